@@ -1,0 +1,31 @@
+namespace Lighting
+{
+	using System;
+
+	using Torvolio.MeltaBex.Public;
+	using Torvolio.MeltaBex;
+	using SceneFactories;
+
+	/// <summary>
+	/// Ambient light factory.
+	/// </summary>
+	[Serializable]
+	class AmbientLightNodeFactory : SceneNodeFactory
+	{
+		#region ILightFactory Members
+
+		public override string Name
+		{
+			get { return "AmbientLight"; }
+		}
+
+		/// <summary>
+		/// Each call returns a new AmbientLightNode tied to this factory.
+		/// </summary>
+		public override ISceneNode CreateNode()
+		{ return new AmbientLightNode(this); }
+
+		#endregion
+
+	}
+}

@@ -1,0 +1,42 @@
+using System;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu.Geometry;
+using Torvolio.CyVisu.Public;
+
+namespace SceneFactories
+{
+	/// <summary>
+	/// Factory class for GeometryNodes
+	/// </summary>
+	[Serializable]
+	class GeometryNodeFactory: SceneNodeFactory
+	{
+		#region Properties
+		
+		/// <summary>
+		/// Gets the class name of the tyoe of nodes this factory creates.
+		/// </summary>
+		public override string Name
+		{
+			get
+			{
+				// The returned name is the key for creating nodes by class name, so it must stay
+				// "GeometryNode" for lookups to find this factory.
+				return "GeometryNode";
+			}
+		}
+
+		#endregion
+		#region Methods	
+
+		/// <summary>
+		/// Creates a new GeometryNode
+		/// </summary>
+		/// <returns></returns>
+		public override ISceneNode CreateNode()
+		{
+			return new GeometryNode(this);
+		}
+		#endregion
+	}
+}

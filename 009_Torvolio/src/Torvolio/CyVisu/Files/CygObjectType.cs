@@ -1,0 +1,25 @@
+// ---------------------------------------------------------------------
+// Enumeration for the different types of CYA objects
+// ---------------------------------------------------------------------
+
+namespace Torvolio.CyVisu.Files
+{
+
+  public enum CygObjectType
+  {
+
+    /// <summary>
+    /// Zero is the default value of a field of this type that was never set.
+    /// </summary>
+    NotSpecified = 0,
+    Window,				// normal window
+    Door,				// door
+    RoofWindow,				// roof window
+    /// <summary>
+    /// A new kind goes after this one, so the values already in use keep their numbers.
+    /// </summary>
+    SolarPanel				// Solar Panel
+
+  }
+
+}

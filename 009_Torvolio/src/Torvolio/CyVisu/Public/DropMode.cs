@@ -1,0 +1,27 @@
+// ---------------------------------------------------------------------
+// Enumeration for drag&drop modes of objects
+// ---------------------------------------------------------------------
+
+namespace Torvolio.CyVisu.Public
+{
+  using System.ComponentModel;
+  using System.Runtime.InteropServices;
+
+  // @enum DropMode
+  [ ComVisible(true) ]
+  [ TypeConverter(typeof(LocalizedEnumConverter)) ]
+  public enum DropMode
+  {
+    /// <summary>
+    /// Names are shown through LocalizedEnumConverter, so a new value also needs a localized name.
+    /// </summary>
+    None,				// no drop support
+    Fixed,				// object cannot be moved
+    Floor,				// object can only be moved along the floor
+    /// <summary>
+    /// Values are numbered from zero in order, so new modes go at the end.
+    /// </summary>
+    Ceiling				// object can only be moved along the ceiling
+  }
+
+}

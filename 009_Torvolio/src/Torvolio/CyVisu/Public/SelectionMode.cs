@@ -1,0 +1,23 @@
+using System.Runtime.InteropServices;
+
+
+
+namespace Torvolio.CyVisu.Public
+{
+    /// <summary>
+    /// COM-visible, so the numeric values Frame = 0 and Material = 1 are seen by COM clients.
+    /// </summary>
+    [ComVisibleAttribute(true), ]
+    public enum SelectionMode
+    {
+        // *******************************************************************
+        // Frame
+
+        Frame=0,
+
+        // *******************************************************************
+        // Material
+
+        Material,
+    };
+}

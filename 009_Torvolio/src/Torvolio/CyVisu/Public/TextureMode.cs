@@ -1,0 +1,29 @@
+using System.Runtime.InteropServices;
+
+
+
+namespace Torvolio.CyVisu.Public
+{
+    /// <summary>
+    /// COM-visible, with Planar = 0 and the following members counting up. Reordering changes the
+    /// values COM clients receive.
+    /// </summary>
+    [ComVisibleAttribute(true), ]
+    public enum TextureMode
+    {
+        // *******************************************************************
+        // Planar
+
+        Planar = 0,
+
+        // *******************************************************************
+        // Cylinder
+
+        Cylinder,
+
+        // *******************************************************************
+        // Sphere
+
+        Sphere
+    };
+}

@@ -1,0 +1,528 @@
+using System;
+using System.Collections.Generic;
+using System.Windows.Forms;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Display;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CaltaRa.PlugIn;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Display;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using FenviVan.MelvaTix.Elements.Ceiling;
+using FenviVan.MelvaTix.Elements.Floor;
+using FenviVan.MelvaTix.Elements.Roof;
+
+namespace Torvolio.PlugIns.ConstructionalParts.Building
+{
+    /// <summary>
+    /// Rectangle tool in three steps: points 1–3 span the choose rectangle, point 4 is the
+    /// reference point, point 5 applies the shift.
+    /// </summary>
+    public class ExtendBuildingTool : ToolRectangle
+    {
+        /// <summary>
+        /// The same flags are used to disable and re-enable all view managers around bulk view
+        /// changes.
+        /// </summary>
+        private const ViewManEnableToggleFlags ViewManToggleFlags = (ViewManEnableToggleFlags) 2;
+
+        public BaseObjectCollList HittedObjects
+        {
+            get
+            {
+                return hittedObjects;
+            }
+        }
+
+        public Poly3 ChooseRect
+        {
+            get
+            {
+                return chooseRect;
+            }
+        }
+
+        public Vector3 Translation
+        {
+            get
+            {
+                return translation;
+            }
+        }
+
+        /// <summary>
+        /// The given exclusive mode goes to the base, but exclusivityMode is then set to emNone.
+        /// </summary>
+        public ExtendBuildingTool(IViewMap viewMap, Document doc, BFoil foil, string undoText, CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode, int nPoints, RectType rectType, bool showOptionsControl, ChooseType chooseType) : base(doc, foil, undoText, cursor, exclusiveMode, nPoints, rectType)
+        {
+            exclusivityMode = ExclusiveMode.emNone;
+            // Only objects of exactly these types are picked; the check compares the exact runtime
+            // type, so subclasses do not match.
+            reshapeableTypes.Add(typeof(BaseWall));
+            reshapeableTypes.Add(typeof(BaseBearer));
+            reshapeableTypes.Add(typeof(BaseRoofShape));
+            reshapeableTypes.Add(typeof(BaseSupport));
+            reshapeableTypes.Add(typeof(BaseChimney));
+            reshapeableTypes.Add(typeof(BaseCeiling));
+            showOptions = showOptionsControl;
+            objectChooseType = chooseType;
+            var flag = cursor == null;
+            if (flag)
+            {
+                CreateDefaultCursor(false);
+            }
+
+            startViewMap = viewMap;
+        }
+
+        public override void SetStatusbarText()
+        {
+            // Once the rectangle is done the status bar shows the reference point, rounded to 2
+            // decimals.
+            var flag = Count > 2;
+            if (flag)
+            {
+                CyCore.Application.StatusbarText = string.Format("{0} x: {1,6:F2}, y: {2,6:F2}, z: {3,6:F2}", ResourceHelper.GetString("strExtendBuildingReferencePoint"), Util.Round(CurrentPoint.x, 2), Util.Round(CurrentPoint.y, 2), Util.Round(CurrentPoint.z, 2));
+            }
+            else
+            {
+                base.SetStatusbarText();
+            }
+        }
+
+        protected override Result TransferPoint(Vector3 point)
+        {
+            // Points only count in a top view; anywhere else the click is accepted and ignored.
+            var flag = startViewMap.ViewMan is ViewManTopView;
+            Result result;
+            if (flag)
+            {
+                result = base.TransferPoint(point);
+                try
+                {
+                    var flag2 = Count == 3;
+                    if (flag2)
+                    {
+                        chooseRect.Points.Clear();
+                        chooseRect.Points.AddRange(Points);
+                        // The fourth corner is point 3 moved by the length of side 1–2 in the
+                        // direction from point 2 to point 1. E.g. P0=(4,0), P1=(0,0), P2=(0,3)
+                        // gives (4,3).
+                        var vector = new Vector2(Points[0] - Points[1]).Normalized();
+                        var value = new Vector2(Points[2]);
+                        var value2 = value.AddedToPoint(Points[0].GetDistanceTo(Points[1]), vector);
+                        // The new corner takes the z of point 3.
+                        chooseRect.Points.Add(new Vector3(value2, Points[2].z));
+                        result = Result.rOK;
+                        CollectHittedObjects();
+                        var flag3 = hittedObjects.Count == 0;
+                        if (flag3)
+                        {
+                            // An empty pick ends the tool at once, since there is nothing to move.
+                            result = Result.rFinish;
+                        }
+                    }
+
+                    var flag4 = Count == 4;
+                    if (flag4)
+                    {
+                        // Picked objects are shown transparent while the new position is chosen.
+                        SetTransparency(true);
+                        var flag5 = showOptions;
+                        if (flag5)
+                        {
+                            optionsControl = new ToolExtendBuildingOptionsControl(this, false, false, true);
+                        }
+
+                        UpdateCursor();
+                        // The translation starts as the reference point itself; UpdateTranslation
+                        // replaces it with a delta on the next mouse move.
+                        translation.CopyValuesFrom(point);
+                    }
+
+                    var flag6 = Count == 5;
+                    if (flag6)
+                    {
+                        ApplyTranslation();
+                        result = Result.rFinish;
+                    }
+                }
+                catch (BaseException)
+                {
+                }
+                catch (Exception ex)
+                {
+                    Logging.Log(this, "TransferPoint", ex, LoggingType.ltError);
+                }
+            }
+            else
+            {
+                result = Result.rOK;
+            }
+
+            return result;
+        }
+
+        public override Result OnMouseMove(object sender, MouseEventArgs e, IViewMapGeo viewMap)
+        {
+            var result = base.OnMouseMove(sender, e, viewMap);
+            // Only after the reference point exists is the live delta shown in the options
+            // control.
+            var flag = Count > 3 && Points[3] != null;
+            if (flag)
+            {
+                UpdateTranslation(CurrentPoint);
+                var flag2 = optionsControl != null;
+                if (flag2)
+                {
+                    var toolExtendBuildingOptionsControl = optionsControl as ToolExtendBuildingOptionsControl;
+                    if (toolExtendBuildingOptionsControl != null)
+                    {
+                        toolExtendBuildingOptionsControl.CurrentDX = translation.x;
+                        toolExtendBuildingOptionsControl.CurrentDY = translation.y;
+                        toolExtendBuildingOptionsControl.CurrentDZ = translation.z;
+                    }
+                }
+            }
+
+            return result;
+        }
+
+        public override Result Finish(bool aborted)
+        {
+            var result = base.Finish(aborted);
+            var flag = !aborted && result == Result.rFinish;
+            if (flag)
+            {
+                ApplyTranslation();
+            }
+
+            var flag2 = aborted;
+            if (flag2)
+            {
+                SetTransparency(false);
+            }
+
+            return result;
+        }
+
+        public void UpdateTranslation(Vector3 curPoint)
+        {
+            // The check covers 3 points but reads index 3, so it needs a fourth point to be
+            // present.
+            var flag = chooseRect == null || Points.Count <= 2 || Points[3] == null;
+            if (!flag)
+            {
+                // Delta is mouse point minus reference point plus the toggle offset, with z forced
+                // to 0, so moves stay in plan. E.g. reference (2,1,0), mouse (5,3,1), zero offset
+                // gives (3,2,0).
+                translation.CopyValuesFrom(curPoint - Points[3] + ToggleOffset);
+                translation.z = 0.0;
+            }
+        }
+
+        private void ApplyTranslation()
+        {
+            // While an undo entry is open the move is not applied; the tool only resets.
+            var flag = document.DocUndoManager.CurrentEntry != null;
+            if (flag)
+            {
+                SetTransparency(false);
+                hittedObjects.Clear();
+                Points.Clear();
+                Count = 0;
+                UpdateCursor();
+            }
+            else
+            {
+                // Views are only re-enabled in finally if this call disabled them.
+                bool flag2 = document.DisableAllViewMans(ViewManToggleFlags);
+                try
+                {
+                    var baseObjectCollList = new BaseObjectCollList();
+                    var list = new List<BaseObjectEventDataReshaped>();
+                    foreach (IBaseObject baseObject in hittedObjects)
+                    {
+                        var baseObject2 = (BaseObject) baseObject;
+                        var reshapeable = baseObject2 as IReshapeable;
+                        if (reshapeable != null)
+                        {
+                            var geometricData = reshapeable.GeometricData;
+                            if (geometricData != null)
+                            {
+                                var line = geometricData as Line3;
+                                if (line != null)
+                                {
+                                    var line2 = new Line3(geometricData as Line3);
+                                    var line3 = new Line3(line2);
+                                    // Both ends inside moves the line whole; else only the inside
+                                    // end moves, so the line stretches.
+                                    var flag3 = chooseRect.IsPointInside(line2.p1, true, true) && chooseRect.IsPointInside(line2.p2, true, true);
+                                    if (flag3)
+                                    {
+                                        line3.Translate(translation);
+                                    }
+                                    else
+                                    {
+                                        var flag4 = chooseRect.IsPointInside(line2.p1, true, true);
+                                        if (flag4)
+                                        {
+                                            line3.p1.Translate(translation);
+                                        }
+                                        else
+                                        {
+                                            var flag5 = chooseRect.IsPointInside(line2.p2, true, true);
+                                            if (flag5)
+                                            {
+                                                line3.p2.Translate(translation);
+                                            }
+                                        }
+                                    }
+
+                                    baseObjectCollList.Add(baseObject2);
+                                    // Each object is paired with its old and new geometry; both
+                                    // lists must stay in the same order for ReshapeObjects.
+                                    list.Add(new BaseObjectEventDataReshaped(line2, line3));
+                                }
+                                else
+                                {
+                                    var poly = geometricData as Poly3;
+                                    if (poly != null)
+                                    {
+                                        var poly2 = new Poly3(geometricData as Poly3);
+                                        var poly3 = new Poly3(poly2);
+                                        // Poly points move one by one, only those inside the
+                                        // rectangle, so shapes can be stretched.
+                                        for (var num = 0; num < poly2.PointCount; num++)
+                                        {
+                                            var vector = poly2.Points[num];
+                                            var flag6 = chooseRect.IsPointInside(vector, true, true);
+                                            if (flag6)
+                                            {
+                                                poly3.Points[num].Translate(translation);
+                                            }
+                                        }
+
+                                        baseObjectCollList.Add(baseObject2);
+                                        list.Add(new BaseObjectEventDataReshaped(poly2, poly3));
+                                    }
+                                    else
+                                    {
+                                        var vector2 = geometricData as Vector3;
+                                        if (vector2 != null)
+                                        {
+                                            // Point objects move whole; they were only picked if
+                                            // the point was inside.
+                                            var vector3 = new Vector3(geometricData as Vector3);
+                                            var vector4 = new Vector3(vector3);
+                                            vector4.Translate(translation);
+                                            baseObjectCollList.Add(baseObject2);
+                                            list.Add(new BaseObjectEventDataReshaped(vector3, vector4));
+                                        }
+                                    }
+                                }
+                            }
+                        }
+                    }
+
+                    document.ReshapeObjects(baseObjectCollList, list, true);
+                }
+                finally
+                {
+                    // State is reset even if reshaping throws, so the next use starts from the
+                    // first point.
+                    SetTransparency(false);
+                    hittedObjects.Clear();
+                    Points.Clear();
+                    Count = 0;
+                    UpdateCursor();
+                    if (flag2)
+                    {
+                        document.EnableAllViewMans(true);
+                    }
+                }
+            }
+        }
+
+        /// <summary>
+        /// Fills hittedObjects with objects whose geometry has a point inside the rectangle, and
+        /// records the lowest story or foil level seen.
+        /// </summary>
+        private void CollectHittedObjects()
+        {
+            var flag = chooseRect == null || chooseRect.PointCount <= 2;
+            if (!flag)
+            {
+                hittedObjects.Clear();
+                var baseEnvironment = AECManager.GetEnvironment(document);
+                var flag2 = baseEnvironment == null;
+                if (!flag2)
+                {
+                    // 10000 is the starting value; it stays there if no story passes the filter.
+                    minLevel = 10000.0;
+                    foreach (BBuilding baseBuilding in baseEnvironment.Buildings)
+                    {
+                        // AllBuildings takes every building; the other two options keep only the
+                        // current building.
+                        var flag3 = objectChooseType == ChooseType.AllBuildings || baseBuilding == baseEnvironment.CurrentBuilding;
+                        if (flag3)
+                        {
+                            foreach (BStory baseStory in baseBuilding.Stories)
+                            {
+                                // CurrentStory limits to the current story; CurrentBuilding and
+                                // AllBuildings take all stories.
+                                var flag4 = objectChooseType != ChooseType.CurrentStory || baseStory == baseBuilding.CurrentStory;
+                                if (flag4)
+                                {
+                                    minLevel = Util.Min(minLevel, ((AECModelNode) baseStory).Level);
+                                    foreach (IBaseObject baseObject in baseStory.Foils.BaseObjectList)
+                                    {
+                                        var bfoil = (BFoil) baseObject;
+                                        minLevel = Util.Min(minLevel, bfoil.WorkingPlane.PlanePoint.z);
+                                        foreach (IBaseObject baseObject2 in ((BGroup) bfoil).BaseObjectList)
+                                        {
+                                            var baseObject3 = (BaseObject) baseObject2;
+                                            var flag5 = !reshapeableTypes.Contains(baseObject3.GetType());
+                                            if (!flag5)
+                                            {
+                                                var reshapeable = baseObject3 as IReshapeable;
+                                                var flag6 = reshapeable != null;
+                                                // Objects that refuse translation are never picked.
+                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Translation))
+                                                {
+                                                    var geometricData = reshapeable.GeometricData;
+                                                    var flag7 = geometricData != null;
+                                                    if (flag7)
+                                                    {
+                                                        var line = geometricData as Line3;
+                                                        if (line != null)
+                                                        {
+                                                            var flag8 = chooseRect.IsPointInside(line.p1, true, true) || chooseRect.IsPointInside(line.p2, true, true);
+                                                            if (flag8)
+                                                            {
+                                                                hittedObjects.Add(baseObject3);
+                                                            }
+                                                        }
+                                                        else
+                                                        {
+                                                            var poly = geometricData as Poly3;
+                                                            if (poly != null)
+                                                            {
+                                                                foreach (Vector3 point in poly.Points)
+                                                                {
+                                                                    var flag9 = chooseRect.IsPointInside(point, true, true);
+                                                                    if (flag9)
+                                                                    {
+                                                                        hittedObjects.Add(baseObject3);
+                                                                        // One point inside is enough; break keeps a poly
+                                                                        // from being added more than once.
+                                                                        break;
+                                                                    }
+                                                                }
+                                                            }
+                                                            else
+                                                            {
+                                                                var vector = geometricData as Vector3;
+                                                                if (vector != null)
+                                                                {
+                                                                    var flag10 = chooseRect.IsPointInside(vector, true, true);
+                                                                    if (flag10)
+                                                                    {
+                                                                        hittedObjects.Add(baseObject3);
+                                                                    }
+                                                                }
+                                                            }
+                                                        }
+                                                    }
+                                                }
+                                            }
+                                        }
+                                    }
+                                }
+                            }
+                        }
+                    }
+                }
+            }
+        }
+
+        /// <summary>
+        /// Each element is taken out of and put back into the views so the transparency change
+        /// shows.
+        /// </summary>
+        private void SetTransparency(bool toggle)
+        {
+            var flag = document.DisableAllViewMans(ViewManToggleFlags);
+            try
+            {
+                foreach (IBaseObject baseObject in hittedObjects)
+                {
+                    var baseObject2 = (BaseObject) baseObject;
+                    var baseConstructionalElement = baseObject2 as BConstructionalElement;
+                    if (baseConstructionalElement != null)
+                    {
+                        document.ViewManRemove(baseObject2, false);
+                        baseConstructionalElement.TransparentVisualization = toggle;
+                        document.ViewManInsert(baseObject2, false);
+                    }
+                }
+            }
+            finally
+            {
+                if (flag)
+                {
+                    document.EnableAllViewMans(true);
+                }
+            }
+        }
+
+        private void UpdateCursor()
+        {
+            // Below four points or with no hits, the default cursor is used.
+            var flag = Points.Count <= 3 || hittedObjects == null || hittedObjects.Count <= 0;
+            if (flag)
+            {
+                CreateDefaultCursor(false);
+            }
+            else
+            {
+                UpdateAllViews(ViewUpdateReason.urName);
+                // The new cursor gets the reference point and the lowest level found when picking.
+                var extendBuildingCursor = new ExtendBuildingCursor(this, Points[3], minLevel);
+                cursor = extendBuildingCursor;
+                UpdateAllViews(ViewUpdateReason.urAll);
+            }
+        }
+
+        private readonly bool showOptions;
+
+        private ChooseType objectChooseType;
+
+        private double minLevel;
+
+        private BaseObjectCollList hittedObjects = new BaseObjectCollList();
+
+        private Poly3 chooseRect = new Poly3();
+
+        private Vector3 translation = new Vector3();
+
+        private TypeList reshapeableTypes = new TypeList();
+
+        public enum ChooseType
+        {
+            CurrentStory,
+            CurrentBuilding,
+            AllBuildings
+        }
+    }
+}

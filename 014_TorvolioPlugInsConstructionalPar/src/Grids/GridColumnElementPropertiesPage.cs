@@ -1,0 +1,154 @@
+namespace Torvolio.PlugIns.ConstructionalParts.Grids
+{
+	using System;
+	using System.ComponentModel;
+	using System.Text;
+	using System.Windows.Forms;
+
+	using Torvolio.CyCore.Graphics3D;
+	using Torvolio.CaltaRa;
+	using Torvolio.CaltaRa.Elements.Grids;
+	using Torvolio.CaltaRa.Elements;
+	using Torvolio.CaltaRa.Catalog;
+	using Torvolio.CaltaRa.Materials;
+	using Torvolio.CyGUI.Base;
+	using Torvolio.CyGUI.Layout;
+	using Torvolio.CyGUI.Controls;
+
+	using Strings = Torvolio.PlugIns.ConstructionalParts.Resources.Strings;
+    /// <summary>
+    /// Defines the properties page used to set the values of a element component.
+    /// </summary>
+	public partial class GridColumnElementPropertiesPage : CyUserDialogPage
+	{
+		private System.ComponentModel.IContainer components;
+		private System.Windows.Forms.GroupBox grpProperties;
+		private System.Windows.Forms.Label lblMaterial;
+		private AECMaterialDynamicSelector acmsMaterial;
+		private TextureTransformSelector textureSelector;
+		private System.Windows.Forms.CheckBox chkIgnoreOpenings;
+		private System.Windows.Forms.Label lblHeight;
+		private System.Windows.Forms.CheckBox chkContinuous;
+		private System.Windows.Forms.Label lblWidth;
+		private NumericEditor nBorder;
+		private NumericEditor nWidth;
+		private NumericEditor nHeight;
+		private System.Windows.Forms.Label lblBorder;
+		private System.Windows.Forms.ComboBox cbWidths;
+        /// <summary>
+        /// Creates a new instance of the <see cref="GridColumnElementPropertiesPage"/> class.
+        /// </summary>
+		public GridColumnElementPropertiesPage() : this(false)
+		{
+		}
+        /// <summary>
+        /// Creates a new instance of the <see cref="GridColumnElementPropertiesPage"/> class.
+        /// </summary>
+        /// <param name="preInitialize">Determines whether the instance is used for pre initialization.</param>
+		public GridColumnElementPropertiesPage(bool preInitialize)
+		{
+			// A pre-initializing instance builds no controls. It only reads its size and caption
+			// from the resources, and PostInitialize builds the controls later.
+			if (preInitialize)
+			{
+				preInitialized = true;
+				System.Resources.ResourceManager resources = new System.Resources.ResourceManager(typeof(GridColumnElementPropertiesPage));
+				preInitSize = (System.Drawing.Size)(resources.GetObject("$this.Size"));
+				preInitText = resources.GetString("$this.Text");
+			}
+			else
+			InitializeAlignment();
+		}
+		/// <summary>
+		/// Clean up any resources being used.
+		/// </summary>
+		/// <param name="disposing">true if managed resources should be disposed; otherwise, false.</param>
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+			{
+				if (components != null)
+				{
+					components.Dispose();
+				}
+			}
+			base.Dispose(disposing);
+		}
+
+        /// <summary>
+        /// Updates the dialog data of the variable control or the control itself.
+        /// </summary>
+        /// <param name="updateDialogData">true to update the dialog data from this control.</param>
+        /// <returns>A respective enumeration.</returns>
+        protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
+        {
+            if (updatingDialogData)
+                return UpdateDialogDataResult.Undefined;
+            BaseGridColumnElementProperties props = this.Data as BaseGridColumnElementProperties;
+            if (props == null)
+                return UpdateDialogDataResult.NoDataSet;
+            // Stays Failed if an exception is thrown. The exception is logged, not rethrown.
+            UpdateDialogDataResult returnCode = UpdateDialogDataResult.Failed;
+            updatingDialogData = true;
+            try
+            {
+                if (updateDialogData)
+                {
+                    // The stored width includes the right border. For example, 0.05 + 0.5 gives
+                    // 0.55, and reading back subtracts it again to show 0.5.
+                    props.Width = nBorder.Value + nWidth.Value;
+                    props.Height = nHeight.Value;
+                    // Continuous allows resizing in all directions; otherwise only the width is
+                    // resized.
+                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.All : GridResizeOptions.Width;
+                    props.BorderRight = nBorder.Value;
+                    props.IgnoreOpenings = chkIgnoreOpenings.Checked;
+                    returnCode = UpdateDialogDataResult.Success;
+                }
+                else
+                {
+                    nBorder.Value = props.BorderRight;
+                    nWidth.Value = props.Width - props.BorderRight;
+                    nHeight.Value = props.Height;
+                    chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.All;
+                    chkIgnoreOpenings.Checked = props.IgnoreOpenings;
+                    returnCode = UpdateDialogDataResult.User;
+                }
+            }
+            catch (Exception ex)
+            {
+                Torvolio.PrilaZo.Logging.Log(this, "UpdateDialogData", ex, Torvolio.PrilaZo.LoggingType.Error);
+            }
+            finally
+            {
+                updatingDialogData = false;
+            }
+            return returnCode;
+        }
+        protected override void OnDialogPageChanged(object sender, EventArgs e)
+        {
+            base.OnDialogPageChanged(sender, e);
+        }
+
+		void InitializeAlignment()
+		{
+			InitializeComponent();
+		}
+
+		void acmsMaterial_MaterialChanged(object sender, EventArgs e)
+		{
+			// The material is stored as its visual material index, and only when Data is array
+			// element properties.
+			BaseGridArrayElementProperties props = this.Data as BaseGridArrayElementProperties;
+			if (props != null)
+				props.MaterialId = this.acmsMaterial.Material.VisuMaterialIndex;
+		}
+
+		public override void PostInitialize()
+		{
+			base.PostInitialize();
+			// Builds the controls that a pre-initializing constructor skipped.
+			InitializeAlignment();
+		}
+	}
+}

@@ -1,0 +1,14 @@
+using System;
+
+namespace DraraLio.NineRays.Obfuscator
+{
+	/// <summary>
+	/// Marker attribute without data or logic.
+	/// </summary>
+	public class ObfuscateAttribute : Attribute
+	{
+		public ObfuscateAttribute()
+		{
+		}
+	}
+}

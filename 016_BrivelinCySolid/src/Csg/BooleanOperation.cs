@@ -1,0 +1,27 @@
+using System;
+
+namespace Brivelin.CySolid.Csg
+{
+	/// <summary>
+	/// Type of boolean operation.
+	/// </summary>
+	public enum BooleanOperation
+	{
+		/// <summary>
+		/// Merge two objects. This is a join in the 1D, union in the 2D and a fusion in the 3D.
+		/// </summary>
+		Merge,
+		/// <summary>
+		/// Union of two objects.
+		/// </summary>
+		Union,
+		/// <summary>
+		/// Intersection of two objects.
+		/// </summary>
+		Intersection,
+		/// <summary>
+		/// Difference of two objects.
+		/// </summary>
+		Difference 
+	}
+}

@@ -1,0 +1,59 @@
+using System;
+using System.Data;
+using System.Runtime.Serialization;
+
+using Brivelin.CyCore;
+using Brivelin.PrilaZo.Attributes;
+
+namespace Brivelin.PlugIns.SurfaceEditor.GridElements.PartsList
+{
+    [Serializable, ClassVersion( MY_CURRENT_VERSION )]
+    public sealed class FacadeMountingArticle
+        : FacadeArticle
+    {
+        /// <summary>
+        /// Feeds the ClassVersion attribute on the class.
+        /// </summary>
+        private const int MY_CURRENT_VERSION = 1;
+
+
+        // Construction
+        internal FacadeMountingArticle( ArticleType a ) : base( a ) { }
+
+        public FacadeMountingArticle( DataRow dataRow, ArticleType articleType )
+            : base( dataRow, articleType ) { }
+
+        public FacadeMountingArticle( SerializationInfo info, StreamingContext context ) : base( info, context ) { }
+
+        public FacadeMountingArticle( FacadeMountingArticle source ) : base( source )
+        {
+            // Only this constructor sets MountingSystem; after the other constructors here it
+            // stays null until assigned.
+            this.MountingSystem = source.MountingSystem;
+        }
+
+
+        // Properties
+        public String MountingSystem { get; set; }
+
+
+        // Methods - Externe Interfaces
+        /// <summary>Serialisierung - Schnittstelle</summary>
+        /// <param name="info">zu ergänzende Eigenschaften</param>
+        /// <param name="context">beliebig, nicht verwendet</param>
+        public override void GetObjectData( SerializationInfo info, StreamingContext context )
+        {
+            base.GetObjectData( info, context );
+        } //GetObjectData
+
+
+        /// <summary>Artikel klonen</summary>
+        public override object Clone()
+        {
+            // Cloning goes through the copy constructor, so a clone gets the base state plus
+            // MountingSystem; sharing the string reference is enough because strings are
+            // immutable.
+            return new FacadeMountingArticle( this );
+        } //Clone
+    } //class FacadeMountingArticle
+} //namespace

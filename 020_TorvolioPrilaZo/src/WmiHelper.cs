@@ -1,0 +1,54 @@
+namespace Torvolio.PrilaZo
+{
+	/// <summary>
+	/// Reads one property from the first WMI instance that can supply it. Instances are queried
+	/// once, in the constructor.
+	/// </summary>
+	internal class WmiHelper
+	{
+		private readonly System.Management.ManagementClass _mManagementClass;
+		private readonly System.Management.ManagementObjectCollection _mInstances;
+
+		public WmiHelper(string wmiPath)
+		{
+			this._mManagementClass = new System.Management.ManagementClass(wmiPath);
+			this._mInstances = this._mManagementClass.GetInstances();
+		}
+
+		public string GetProperty(string propertyName)
+		{
+			if (this._mInstances == null)
+			{
+				return null;
+			}
+
+			string result = null;
+			foreach (System.Management.ManagementObject managementObject in this._mInstances)
+			{
+				if (!string.IsNullOrEmpty(result))
+				{
+					break;
+				}
+
+				try
+				{
+					var value = managementObject.GetPropertyValue(propertyName);
+					if (value != null)
+					{
+						result = value.ToString();
+					}
+
+					// Stops after the first instance that does not throw, even if its value was
+					// null. Instances that throw are skipped.
+					break;
+				}
+				catch
+				{
+				}
+			}
+
+			return result;
+		}
+	}
+
+}

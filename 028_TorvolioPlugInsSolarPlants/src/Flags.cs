@@ -1,0 +1,84 @@
+using System;
+
+namespace Torvolio.PlugIns.SolarPlants
+{
+    public interface IPolyAreaTool
+    {
+        Torvolio.CyMath.Geo3D.Poly3 CreatePolygon(Torvolio.CyMath.Vector3 point);
+    }
+}
+namespace Torvolio.PlugIns.SolarPlants
+{
+    #region Enum InvalidFlags
+
+    /// <summary>
+    /// Combinable flags for invalid plant settings. No means none is set.
+    /// </summary>
+    [Flags]
+    public enum InvalidFlags
+    {
+        #region No
+
+        No = 0,
+        #endregion
+
+        #region RafterDistance
+
+        RafterDistance = 1,
+        #endregion
+
+        #region SnowLoad
+
+        SnowLoad = 2,
+        #endregion
+
+        #region WindLoad
+
+        WindLoad = 4,
+        #endregion
+
+        #region Module
+
+        Module = 8,
+        #endregion
+
+        #region SnowLoadProfile
+
+        /// <summary>
+        /// 22 is 16 | 4 | 2, so testing for it also matches SnowLoad or WindLoad alone.
+        /// </summary>
+        SnowLoadProfile = 22,
+        #endregion
+
+        #region WindLoadProfile
+
+        /// <summary>
+        /// 50 is 32 | 16 | 2, so it overlaps SnowLoad and SnowLoadProfile.
+        /// </summary>
+        WindLoadProfile = 50,
+        #endregion
+    }
+    #endregion
+
+    #region Flag RoofCladdingType
+
+    [Flags]
+    public enum RoofCladdingType
+    {
+        #region Tile
+
+        Tile = 1,
+        #endregion
+
+        #region CrownTile
+
+        CrownTile = 2,
+        #endregion
+
+        #region Trapeze
+
+        Trapeze = 4,
+        #endregion
+    }
+    #endregion
+}

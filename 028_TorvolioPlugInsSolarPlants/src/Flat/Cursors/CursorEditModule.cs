@@ -1,0 +1,59 @@
+using System.Drawing;
+using System.Drawing.Drawing2D;
+
+using Torvolio.CyCore;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Base.Docking;
+using Torvolio.CyGUI.Base.Docking.Panels;
+using Torvolio.CyGUI.Base.HostDialogPBHelper;
+using Torvolio.CyGUI.Infra.HostDialogPBHelper;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo2D.Section;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Geo3D.Brep;
+using Torvolio.CyMath.Geo3D.Csg;
+using Torvolio.CyMath.Geo3D.Tess;
+using Torvolio.CyMath.Geo3D.Volume;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Collections;
+using Torvolio.PrilaZo.RtfText;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Arrow;
+using Torvolio.CyVisu.Infra;
+
+namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors
+{
+	/// <summary>
+	///   Cursor for a module editing tool
+	/// </summary>
+	public class CursorEditModule : Cursor
+	{
+		/// <summary>
+		///   Initializes a new instance of the <see cref = "T:CursorEditModule" /> class.
+		/// </summary>
+		/// <param name = "tool">The tool to use this cursor.</param>
+		public CursorEditModule( Tool tool )
+			: base( tool )
+		{
+			lineColor = Color.IndianRed;
+			lineWidth = 2;
+		}
+
+		/// <summary>
+		///   Drawing method.
+		/// </summary>
+		/// <param name = "graphics">The drawing graphics object</param>
+		/// <param name = "viewMap">Maping tool.</param>
+		/// <param name = "point">The adjusted point to use.</param>
+		public override void Draw( Graphics graphics, IViewMapGeo viewMap, Vector3 point )
+		{
+			// Only the base drawing is done, without the cursor point. The lines come from
+			// whatever the tool has placed in the cursor.
+			base.Draw( graphics, viewMap, Vector3.zeroVector );
+		}
+	}
+}

@@ -1,0 +1,138 @@
+using System.Collections.Generic;
+using System.Collections;
+namespace evrilix.ListLabel14.Dom
+{
+    /// <summary>
+    /// Provides a typesafe collection class for Templates.
+    /// </summary>
+    public class ListLabelDomCollectionTemplates : ListLabelDomCollectionBase
+    {
+        internal ListLabelDomCollectionTemplates(ListLabelDomItem item)
+            : base(item)
+        {
+        }
+
+        #region protected override void InitializeList()
+        /// <summary>
+        /// Fills the collection with the Dom items
+        /// </summary>
+        protected override void InitializeList()
+        {
+            // Clearing first makes a repeated fill rebuild the list instead of appending
+            // duplicates.
+            Clear();
+            int itemCount = DomItem.ItemCount;
+
+            for (int pos = 0; pos < itemCount; pos++)
+            {
+                // Each template wraps the sub-item at the same position, so list order follows Dom
+                // order.
+                Insert(pos, new ListLabelDomTemplate(DomItem[pos]));
+            }
+        }
+        #endregion protected override void InitializeList()
+
+        #region Indexer
+
+        /// <summary>
+        /// Inserts the background template at the specified index.
+        /// </summary>
+        /// <param name="index"> The index where the new collection item is to be inserted. </param>
+        /// <param name="template"> A new Dom background template item. </param>
+        internal void Insert(int index, ListLabelDomTemplate template)
+        {
+            List.Insert(index, template);
+        }
+
+        /// <summary>
+        /// Indexer property to access an object of the collection by its positional index.
+        /// </summary>
+        public ListLabelDomTemplate this[int index]
+        {
+            get
+            {
+                // The cast relies on only templates being inserted.
+                return (ListLabelDomTemplate)List[index];
+            }
+        }
+        #endregion Indexer
+
+        #region GetEnumerator
+
+        /// <summary>
+        /// Returns an enumerator that can iterate through the ListLabelDomTemplates.
+        /// </summary>
+        /// <returns>A ListLabelDomTemplateEnumerator for the ListLabelDomTemplates.</returns>
+        public ListLabelDomTemplateEnumerator GetEnumerator()
+        {
+            return new ListLabelDomTemplateEnumerator(this);
+        }
+
+        /// <summary>
+        /// Provides a typesafe enumerator for the ListLabelDomTemplates collection class.
+        /// </summary>
+        public class ListLabelDomTemplateEnumerator : System.Collections.IEnumerator
+        {
+            #region Declarations
+            private System.Collections.IEnumerator baseEnumerator;
+            private System.Collections.IEnumerable temp;
+            #endregion
+
+            internal ListLabelDomTemplateEnumerator(ListLabelDomCollectionTemplates mappings)
+            {
+                // The collection is enumerated through its non-generic IEnumerable; Current casts
+                // each element.
+                this.temp = mappings;
+                this.baseEnumerator = temp.GetEnumerator();
+            }
+
+            /// <summary>
+            /// Gets the current element in the collection.
+            /// </summary>
+            /// <returns>The current element in the collection.</returns>
+            public ListLabelDomTemplate Current
+            {
+                get
+                {
+                    return (ListLabelDomTemplate)baseEnumerator.Current;
+                }
+            }
+
+            object System.Collections.IEnumerator.Current
+            {
+                get
+                {
+                    return baseEnumerator.Current;
+                }
+            }
+
+            /// <summary>
+            /// Advances the enumerator to the next element of the collection.
+            /// </summary>
+            /// <returns><b>true</b> if the enumerator was successfully advanced to the next element; <b>false</b> if the enumerator has passed the end of the collection.</returns>
+            public bool MoveNext()
+            {
+                return baseEnumerator.MoveNext();
+            }
+
+            bool System.Collections.IEnumerator.MoveNext()
+            {
+                return baseEnumerator.MoveNext();
+            }
+
+            /// <summary>
+            /// Sets the enumerator to its initial position, which is before the first element in the collection. 
+            /// </summary>
+            public void Reset()
+            {
+                baseEnumerator.Reset();
+            }
+
+            void System.Collections.IEnumerator.Reset()
+            {
+                baseEnumerator.Reset();
+            }
+        }
+        #endregion GetEnumerator
+    }
+}

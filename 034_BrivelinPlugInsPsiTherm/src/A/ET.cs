@@ -1,0 +1,6 @@
+namespace A {
+   /// <summary>
+   /// Declares no members.
+   /// </summary>
+   internal class ET { }
+}

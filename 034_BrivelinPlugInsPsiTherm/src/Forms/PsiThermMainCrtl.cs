@@ -1,0 +1,521 @@
+using System;
+using System.Windows.Forms;
+using Infragistics.Win;
+using Aecplus;
+using A;
+using Brivelin.CyCore;
+using Brivelin.CyGUI.Base;
+using Brivelin.PrilaZo.Tools;
+using Brivelin.PlugIns.PsiTherm.Elements;
+using Brivelin.PlugIns.PsiTherm.Printout;
+
+namespace Brivelin.PlugIns.PsiTherm.Forms
+{
+    public partial class PsiThermMainCrtl : UserControl
+    {
+        private void OnFRsiValueChanged(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+            // When locked, the panel is refreshed with atu(false) so the edited control is not
+            // written into the properties and nothing is stored.
+            if (IsFeatureLocked())
+            {
+                atu(false);
+            }
+            else
+            {
+                PsiDetailProperties currentDialogProps = atw();
+                if (currentDialogProps == null)
+                    return;
+
+
+                bool changeProp = false;
+
+                // While FRsiAutoTsi is set, the position and Tsi fields are ignored here, so
+                // values typed into them never reach the properties.
+                if (!currentDialogProps.FRsiAutoTsi)
+                {
+                    if (sender == aby)
+                        currentDialogProps.FRsiPosX = L(currentDialogProps.FRsiPosX, aby, ref changeProp);
+                    if (sender == aca)
+                        currentDialogProps.FRsiPosY = L(currentDialogProps.FRsiPosY, aca, ref changeProp);
+                    if (sender == acc)
+                        currentDialogProps.FRsiTsi = L(currentDialogProps.FRsiTsi, acc, ref changeProp);
+                }
+                // Likewise, Te and Ti are only taken from the controls while FRsiAutoTiTe is off.
+                if (!currentDialogProps.FRsiAutoTiTe)
+                {
+                    if (sender == acm)
+                        currentDialogProps.FRsiTe = L(currentDialogProps.FRsiTe, acm, ref changeProp);
+                    if (sender == acj)
+                        currentDialogProps.FRsiTi = L(currentDialogProps.FRsiTi, acj, ref changeProp);
+                }
+                if (sender == acw)
+                    currentDialogProps.FRsiMinValue = L(currentDialogProps.FRsiMinValue, acw, ref changeProp);
+
+                // changeProp is only set by L when a value actually differs, so the mesh is
+                // cleared only on a real change and not on every event.
+                if (changeProp)
+                {
+                    UpdateDialogDataResult result = atu(true);
+                    F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
+                }
+            }
+        }
+
+        private void OnValueChanged(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+
+            UpdateDialogDataResult result = atu(true);
+        }
+
+        private void OnFRsiAutoCheckChanged(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+
+            if (IsFeatureLocked())
+            {
+                UpdateDialogDataResult lockedResult = atu(false);
+                return;
+            }
+
+            PsiDetailProperties currentDialogProps = atw();
+            if (currentDialogProps == null)
+                return;
+
+            if (sender == abx)
+            {
+                #region
+                // Confirmation is only asked when the checkbox disagrees with the stored flag; if
+                // the user declines, atu(false) refreshes the panel from the unchanged properties.
+                if (currentDialogProps.FRsiAutoTsi != abx.Checked)
+                {
+                    if (!F(ResourceHelper.GetString(ZT.L(21884))))
+                    {
+                        UpdateDialogDataResult updateResult = atu(false); //not changed
+                        return;
+                    }
+                }
+                // The mesh is cleared whenever this branch is reached, even if the flag was
+                // already equal to the checkbox.
+                currentDialogProps.FRsiAutoTsi = abx.Checked;
+                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
+                #endregion
+            }
+            if (sender == acn)
+            {
+                #region
+                if (currentDialogProps.FRsiAutoTiTe != acn.Checked)
+                {
+                    if (!F(ResourceHelper.GetString(ZT.L(21884))))
+                    {
+                        UpdateDialogDataResult updateResult = atu(false); //not changed
+                        return;
+                    }
+                }
+                currentDialogProps.FRsiAutoTiTe = acn.Checked;
+                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
+                #endregion
+            }
+            // atu(false) is used here because the flags were already written directly above, so
+            // the panel is only refreshed.
+            UpdateDialogDataResult result = atu(false);
+        }
+
+        private void OnIsoStepDistanceChanged(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+
+            PsiDetailProperties currentDialogProps = atw();
+            if (currentDialogProps == null)
+                return;
+
+            // The comparison must come before atu(true), which stores the new value; afterwards
+            // the difference would always be zero and isotherms would never be rebuilt. The
+            // 0.00001 tolerance ignores rounding noise, so 0.5 against 0.500001 counts as
+            // unchanged.
+            bool recreateIsohermen = Math.Abs(yz.Value - currentDialogProps.DrawIsoStepDistance) > 0.00001;
+
+
+            UpdateDialogDataResult result = atu(true);
+            if (recreateIsohermen)
+                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeIsoThermDistance));
+        }
+
+        private void OnHeatFlowIsoStepCountChanged(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+
+            PsiDetailProperties currentDialogProps = atw();
+            if (currentDialogProps == null)
+                return;
+
+            // Same order as for the step distance: compare first, then store, then request the
+            // redraw.
+            bool recreateIsohermen = Math.Abs(abm.Value - currentDialogProps.DrawHeatFlowIsoStepCount) > 0.00001;
+
+            UpdateDialogDataResult result = atu(true);
+            if (recreateIsohermen)
+                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeIsoThermDistance));
+        }
+
+        private void OnCalculationOptionClicked(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+            // The eClick event is sent before the dialog data is stored and eClicked after it, so
+            // listeners can see the state both before and after.
+            L(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClick));
+
+            UpdateDialogDataResult result = atu(true);
+
+            L(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClicked));
+        }
+
+        private void OnHeatFlowArrowSettingsChanged(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+
+            PsiDetailProperties currentDialogProps = atw();
+            if (currentDialogProps == null)
+                return;
+
+            // Arrows are rebuilt when either the maximum length or the grid distance changed
+            // beyond the tolerance; both are read before atu stores them.
+            bool recreateArrows = Math.Abs(ade.Value - currentDialogProps.DrawHeatFlowArrowMaxLen) > 0.00001 || Math.Abs(adg.Value - currentDialogProps.DrawHeatFlowArrowGridDist) > 0.00001;
+
+            UpdateDialogDataResult result = atu(true);
+            if (recreateArrows)
+                F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedChangeHeatFlowArrows));
+        }
+
+        private void OnCreateFemFileClicked(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+
+            F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eCleckedCreateFEMFile));
+        }
+
+        internal bool IsFeatureLocked()
+        {
+            return IsFeatureLocked(true);
+        }
+
+        internal bool IsFeatureLocked(bool showMessage)
+        {
+            if (PsiTherm.al == 0)
+                return false;
+
+            bool flag = PsiTherm.al < 5;
+            if (flag)
+            {
+                if (showMessage)
+                    Document.ShowFunctionNotAvailable(ResourceHelper.GetString(ZT.L(9803)));
+            }
+            return flag;
+        }
+
+        internal bool IsPrintFeatureLocked(bool showMessage)
+        {
+            if (PsiTherm.al == 0)
+                return false;
+
+            bool flag = PsiTherm.al < 4;
+            if (flag)
+            {
+                if (showMessage)
+                    Document.ShowFunctionNotAvailable(ResourceHelper.GetString(ZT.L(21499)));
+            }
+            return flag;
+        }
+
+        private bool IsPrintFeatureLocked()
+        {
+            return IsPrintFeatureLocked(true);
+        }
+
+        private void OnPrintOutClicked(object sender, EventArgs e)
+        {
+            if (xp)
+                return;
+            F(new PsiEventArgs(this, ZT.L(7376), ePsiEventArgsDescription.eClickedPrintOut));
+        }
+
+        /// <summary>
+        /// DM.V needs PsiTherm.am of 4 or more and DM.H needs 5 or more; any other module is
+        /// reported as unlicensed without a notice.
+        /// </summary>
+        private bool IsModuleLicensed(DM module, bool showMessage)
+        {
+            if (module == DM.V)
+            {
+                bool result = PsiTherm.am >= 4;
+                if (!result && showMessage)
+                {
+                    string text = string.Format(ResourceHelper.GetString(ZT.L(21554)), ZT.L(45918));
+                    // When PsiTherm.ao matches that resource string, one part of the notice text
+                    // is swapped for another before it is shown.
+                    if (PsiTherm.ao == ZT.L(7688))
+                        text = text.Replace(ZT.L(45925), ZT.L(45946));
+                    Document.ShowFunctionNotAvailable(text);
+                }
+                return result;
+            }
+            if (module == DM.H)
+            {
+                bool result = PsiTherm.am >= 5;
+                if (!result && showMessage)
+                {
+                    string text = string.Format(ResourceHelper.GetString(ZT.L(21554)), ZT.L(45918));
+                    if (PsiTherm.ao == ZT.L(7688))
+                        text = text.Replace(ZT.L(45925), ZT.L(45946));
+                    Document.ShowFunctionNotAvailable(text);
+                }
+                return result;
+            }
+            return false;
+        }
+
+        private void OnExtendedPrintOutClicked(object sender, EventArgs e)
+        {
+            // Extended printouts check the print licence before xp, so the notice appears even
+            // while xp is set.
+            if (IsPrintFeatureLocked())
+                return;
+
+            if (xp)
+                return;
+
+            F(new PsiEventArgs(this, ZT.L(8640), ePsiEventArgsDescription.eClickedPrintOut));
+        }
+
+        private void OnSecondExtendedPrintOutClicked(object sender, EventArgs e)
+        {
+            if (IsPrintFeatureLocked())
+                return;
+
+            if (xp)
+                return;
+
+            F(new PsiEventArgs(this, ZT.L(8671), ePsiEventArgsDescription.eClickedPrintOut));
+        }
+
+        private void OnLicensedPrintOutClicked(object sender, EventArgs e)
+        {
+            // This printout is gated by the general feature level (5), not the lower print level.
+            if (IsFeatureLocked())
+                return;
+
+            if (xp)
+                return;
+
+            F(new PsiEventArgs(this, ZT.L(8552), ePsiEventArgsDescription.eClickedPrintOut));
+        }
+
+        private void OnPrintOutMouseClick(object sender, MouseEventArgs e)
+        {
+            if (xp)
+                return;
+
+            // Only a right click starts this printout; other buttons do nothing.
+            if (e.Button == MouseButtons.Right)
+                F(new PsiEventArgs(this, ZT.L(8706), ePsiEventArgsDescription.eClickedPrintOut));
+        }
+
+        private void OnPrintSettingsClicked(object sender, EventArgs e)
+        {
+            PsiDetailProperties currentDialogProps = atw();
+            if (currentDialogProps == null)
+                return;
+
+            // The dialog works on copies of the four print values, which are written back only
+            // when it closes with OK; Cancel leaves the properties untouched.
+            PsiPrintoutExDlg psiPrintoutExDlg = new PsiPrintoutExDlg(currentDialogProps);
+            psiPrintoutExDlg.PrintBorderTop = currentDialogProps.PrintBorderTop;
+            psiPrintoutExDlg.PrintDependedFromScale = currentDialogProps.PrintDependedFromScale;
+            psiPrintoutExDlg.PrintPixelHeight1 = currentDialogProps.PrintPixelHeight1;
+            psiPrintoutExDlg.PrintPixelWidth1 = currentDialogProps.PrintPixelWidth1;
+
+            if (psiPrintoutExDlg.ShowDialog() == DialogResult.OK)
+            {
+                currentDialogProps.PrintBorderTop = psiPrintoutExDlg.PrintBorderTop;
+                currentDialogProps.PrintDependedFromScale = psiPrintoutExDlg.PrintDependedFromScale;
+                currentDialogProps.PrintPixelHeight1 = psiPrintoutExDlg.PrintPixelHeight1;
+                currentDialogProps.PrintPixelWidth1 = psiPrintoutExDlg.PrintPixelWidth1;
+            }
+        }
+
+        private void OnOptionClicked(object sender, EventArgs e)
+        {
+        }
+
+        /// <summary>
+        /// Every missing link in the view chain yields null, and any exception is swallowed and
+        /// also yields null, so callers only need to check for null.
+        /// </summary>
+        internal PsiDetailElement FindDetailElement()
+        {
+            try
+            {
+                IView theViewRef = TheViewRef;
+                if (theViewRef == null)
+                    return null;
+                if (theViewRef.ViewMap == null)
+                    return null;
+                BFoil viewFoil = theViewRef.ViewMap.ViewFoil;
+                if (viewFoil == null)
+                    return null;
+
+                return PsiDetailElement.Find(viewFoil.BaseObjectList);
+            }
+            catch
+            {
+            }
+            return null;
+        }
+
+        private void OnShowProtocolClicked(object sender, EventArgs e)
+        {
+            PsiDetailElement psiDetailElement = FindDetailElement();
+            if (psiDetailElement != null)
+                psiDetailElement.ShowCalculationProtocol();
+        }
+
+        /// <summary>
+        /// xt marks that the field was entered by the user; the warning on validation is only shown
+        /// while it is set.
+        /// </summary>
+        private void OnGeneLengthEnter(object sender, EventArgs e)
+        {
+            xt = true;
+        }
+
+        private void OnGeneLengthReset(object sender, EventArgs e)
+        {
+            xt = false;
+        }
+
+        private void OnGeneLengthValidated(object sender, EventArgs e)
+        {
+            PsiDetailProperties currentDialogProps = atw();
+            if (currentDialogProps == null)
+                return;
+
+            // The warning appears only if the length differs by more than 0.0001 and the
+            // calculation type is fValue; the value itself is not rejected. xt is always cleared
+            // afterwards.
+            if (Math.Abs(zr.Value - currentDialogProps.GeneLength) > 0.0001 && xt)
+            {
+                if (currentDialogProps.CalcType == ePsiThermTypeOfCalculation.fValue)
+                {
+                    MessageBox.Show(ResourceHelper.GetString(ZT.L(23354)), zm.Text,
+                                MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                }
+            }
+
+            xt = false;
+        }
+
+        private void eHeadUndLAdialogtoolStripMenuItem_Click(object sender, EventArgs e)
+        {
+        }
+
+        private void OnExtraDialogClicked(object sender, EventArgs e)
+        {
+        }
+
+        private void OnAdditionalOptionClicked(object sender, EventArgs e)
+        {
+        }
+
+        /// <summary>
+        /// Probeweise Verwendung von alternativen Randbedingungen ("andere Raumtemperaturen" )
+        /// </summary>
+        /// <param name="sender"></param>
+        /// <param name="e"></param>
+        private void OnMultiTempCheckedChanged(object sender, EventArgs e)
+        {
+            // When locked, the option is switched off both in the properties and on the checkbox,
+            // so it cannot remain set.
+            if (IsFeatureLocked())
+            {
+                PsiDetailProperties currentDialogProps = atw();
+                if (currentDialogProps == null)
+                    return;
+                currentDialogProps.CalcWithMultiTemp = false;
+                aab.Checked = false;
+                return;
+            }
+
+            UpdateDialogDataResult result = atu(true);
+        }
+
+        private void OnMultiTempSettingsClicked(object sender, EventArgs e)
+        {
+            atu(true);
+        }
+
+        private void OnPanelMouseDown(object sender, MouseEventArgs e)
+        {
+        }
+
+        private void OnLicenseCheck(object sender, EventArgs e)
+        {
+            bool flag = IsFeatureLocked();
+        }
+
+        private void OnViewActivated(object sender, EventArgs e)
+        {
+            try
+            {
+                PsiDetailElement psiDetailElement = FindDetailElement();
+                if (psiDetailElement == null)
+                {
+                    // With no detail element in the view, acu is shown and PsiTherm.L is not
+                    // called.
+                    acu.Visible = true;
+                    return;
+                }
+
+                PsiTherm.L(sender, e);
+            }
+            catch
+            {
+            }
+        }
+
+        private void OnPictureSettingsClicked(object sender, EventArgs e)
+        {
+            if (IsFeatureLocked())
+                return;
+
+            PsiDetailElement psiDetailElement = FindDetailElement();
+            if (psiDetailElement == null) return;
+            var psiProps = psiDetailElement.PsiProps;
+            if (psiProps == null) return;
+            PictureSettingPropertyController psiPictureSettingPropertyController = new PictureSettingPropertyController(psiProps);
+
+            psiPictureSettingPropertyController.ShowSettingsDialog();
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                // xu is disposed together with the control because it is not part of the designer
+                // component list.
+                if (xu != null)
+                    xu.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+    }
+}

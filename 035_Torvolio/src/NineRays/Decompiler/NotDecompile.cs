@@ -1,0 +1,8 @@
+namespace NineRays.Decompiler {
+
+    internal class NotDecompile : System.Attribute {
+
+        public NotDecompile() {
+        }
+    }
+}

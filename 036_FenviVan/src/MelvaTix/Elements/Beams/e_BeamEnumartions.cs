@@ -1,0 +1,111 @@
+namespace FenviVan.MelvaTix.Elements.Beams
+{
+	using System;
+
+	/// <summary>
+	/// Enumartion: Art des Balkenschnitts
+	/// </summary>
+	public enum eBeamCutType
+	{
+		/// <summary>
+		/// Cut across the beam or along it.
+		/// </summary>
+		CutBeam,
+		CutAlongBeam
+	}
+
+	/// <summary>
+	/// Enumartion: Zeichnungsarten der Balken
+	/// </summary>
+	public enum eBeamDrawingType
+	{
+		eBaseNcBeam,
+		eBeamAngleValley,
+		eBeamPurlin,
+		eBeamRafter,
+		eBeamTiePiece,
+		eBeamTrimmerJoint,
+		eBeamValleyBoard,
+		eBaseSteelGirder,
+		ePanelElement,
+		eBeamDoubleRafter
+	}
+
+	/// <summary>
+	/// Enumartion: Art der Positionierung
+	/// </summary>
+	public enum eBeamPositionType
+	{
+		eTimberPartsList,
+		eTimberJoineryMachineList
+	}
+
+	/// <summary>
+	/// Flags für die Balkenansicht
+	/// </summary>
+	[Flags]
+	public enum eBeamViewType
+	{
+		/// <summary>
+		/// Bit flags that can be combined.
+		/// </summary>
+		noDetailSolid = 1,
+		systemAxis = 2,
+		placeAxis = 4
+	}
+
+	/// <summary>
+	/// Custom tasks: change the support height or the ground distance.
+	/// </summary>
+	public enum eCustomTask
+	{
+		eChangeSuppHeight,
+		eChangeGroundDis
+	}
+
+	/// <summary>
+	/// Enumartion: Art der Teilung
+	/// </summary>
+	public enum eDivideType
+	{
+		/// <summary>
+		/// Division with variable or fixed spacing between the parts.
+		/// </summary>
+		between_variable,
+		between_invariable
+	}
+
+	/// <summary>
+	/// Kind of NC beam.
+	/// </summary>
+	public enum eNcBeamTypes
+	{
+		FreeTimber,
+		RoofBattens
+	}
+
+	/// <summary>
+	/// Enumartion: Teile eines Balkens
+	/// </summary>
+	public enum eParts
+	{
+		Start,
+		Middle,
+		End
+	}
+
+	/// <summary>
+	/// Enumartion: Lage des Wechsels
+	/// </summary>
+	public enum eTrimmerLocation
+	{
+		/// <summary>
+		/// The first value marks a location not yet known.
+		/// </summary>
+		unknow,
+		left,
+		right,
+		top,
+		bottom
+	}
+}

@@ -1,0 +1,156 @@
+using System.Xml;
+
+namespace FenviVan.MelvaTix
+{
+	/// <summary>
+	/// Steel sectional catalog representation
+	/// </summary>
+	internal partial class SteelSectionCatalog
+	{
+		private void AddHalfHeaTable()	// 1/2 HEA
+		{
+			XmlNode node = this.de.CreateElement("Table");
+			AddAttribute(node, "series","1/2 HEA");
+			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_halfHEA"));
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			this.df.AppendChild(node);
+		}
+		private void AddHalfHebTable()	// 1/2 HEB
+		{
+			XmlNode node = this.de.CreateElement("Table");
+			AddAttribute(node, "series","1/2 HEB");
+			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_halfHEB"));
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			this.df.AppendChild(node);
+		}
+		private void AddHalfHemTable()	// 1/2 HEM
+		{
+			XmlNode node = this.de.CreateElement("Table");
+			AddAttribute(node, "series","1/2 HEM");
+			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_halfHEM"));
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			this.df.AppendChild(node);
+		}
+		private void AddUTable()	// U
+		{
+			XmlNode node = this.de.CreateElement("Table");
+			AddAttribute(node, "series","U");
+			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_U"));
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			this.df.AppendChild(node);
+		}
+		private void AddTTable()	// T
+		{
+			XmlNode node = this.de.CreateElement("Table");
+			AddAttribute(node, "series","T");
+			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_T"));
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			this.df.AppendChild(node);
+		}
+		private void AddZTable()	// Z
+		{
+			XmlNode node = this.de.CreateElement("Table");
+			AddAttribute(node, "series","Z");
+			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_Z"));
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			AddRow(node, "");
+			this.df.AppendChild(node);
+		}
+	}
+}

@@ -1,0 +1,48 @@
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.UI;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo.Collections;
+using Torvolio.CyNcStruct;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyVisu2d;
+using Torvolio.CyVisu.Visu3d;
+using Torvolio.CyNcStruct.Lib3D;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Beams;
+using Torvolio.CaltaRa.JobCode;
+using Torvolio.CyNcStruct.Machine;
+using Torvolio.CyNcStruct.ExportUtil;
+using Torvolio.CyRoof;
+using Torvolio.CyNcStruct.Lib3D.ElemPostProc;
+using Torvolio.CaltaRa.UI;
+using FenviVan.MelvaTix.IxreTia.SectionPair;
+using FenviVan.MelvaTix.Elements.Beams;
+using FenviVan.MelvaTix.Elements.Roof;
+using FenviVan.MelvaTix.IxreTia;
+
+namespace ab {
+	/// <summary>
+	/// Working data for a single rafter beam: its NC node, its transforms and the roof surface or
+	/// crease it came from.
+	/// </summary>
+	internal class RafterBeamInfo {
+		public FenviVan.MelvaTix.Elements.Beams.BeamRafter parentBeam;
+		public Torvolio.CyNcStruct.NcNode ncNode;
+		/// <summary>
+		/// Meant to hold the inverse of beamMat; nothing here keeps the two in step.
+		/// </summary>
+		public Torvolio.CyMath.Matrix34 beamMatInv;
+		public Torvolio.CyMath.Matrix34 beamMat;
+		public D axisEdgeRefs;
+		public Torvolio.CyRoof.CyRoofSurface parentSurface;
+		public FenviVan.MelvaTix.Elements.Roof.BaseRoofCrease parentCrease;
+		public bool isCutedOnHipEdge;
+		public bool isCutedOnValleyEdge;
+	}
+}

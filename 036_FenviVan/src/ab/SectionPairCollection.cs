@@ -1,0 +1,87 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.UI;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo.Collections;
+using Torvolio.CyNcStruct;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyVisu2d;
+using Torvolio.CyVisu.Visu3d;
+using Torvolio.CyNcStruct.Lib3D;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Beams;
+using Torvolio.CaltaRa.JobCode;
+using Torvolio.CaltaRa.Elements.Roof;
+using Torvolio.StdFuncs;
+using Torvolio.CyNcStruct.Machine;
+using Torvolio.CyNcStruct.ExportUtil;
+using Torvolio.CyRoof;
+using Torvolio.CyNcStruct.Lib3D.ElemPostProc;
+using Torvolio.CaltaRa.UI;
+using FenviVan.MelvaTix.IxreTia.SectionPair;
+using FenviVan.MelvaTix.Elements.Beams;
+using FenviVan.MelvaTix.Elements.Roof;
+using FenviVan.MelvaTix.IxreTia;
+
+namespace ab
+{
+    /// <summary>
+    /// A typed list of section pairs.
+    /// </summary>
+    internal class SectionPairCollection : System.Collections.CollectionBase
+    {
+        public int Add(h p)
+        {
+            return List.Add(p);
+        }
+        /// <summary>
+        /// Returns -1 and adds nothing when both sections are the same. Otherwise it always wraps
+        /// them in an ExtendedSectionPair.
+        /// </summary>
+        public int Add(FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s1, FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s2)
+        {
+            if (s1.Equals(s2))
+                return -1;
+            return List.Add(new ExtendedSectionPair(s1, s2));
+        }
+        /// <summary>
+        /// Finds the first pair that contains either section on either side, not only a pair
+        /// holding exactly s1 and s2. Returns null if there is none.
+        /// </summary>
+        public h IsExistObjWithSameSection(FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s1, FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s2)
+        {
+            foreach (var j in List)
+            {
+                // Assumes every entry is an h. Any other entry would give a null p and throw.
+                h p = j as h;
+                if (p.mSec1.Equals(s1) || p.mSec1.Equals(s2))
+                    return p;
+                if (p.mSec2 != null)
+                {
+                    if (p.mSec2.Equals(s1) || p.mSec2.Equals(s2))
+                        return p;
+                }
+            }
+            return null;
+        }
+        public h this[int i]
+        {
+            get
+            {
+                return (h)List[i];
+            }
+            set
+            {
+                List[i] = value;
+            }
+        }
+    }
+}

@@ -1,0 +1,14 @@
+namespace RoofBarStubs
+{
+    /// <summary>
+    /// Class with no members.
+    /// </summary>
+    internal class EmptyRoofStub
+    {
+        #region Konstruktor
+        public EmptyRoofStub()
+        {
+        }
+        #endregion
+    }
+}

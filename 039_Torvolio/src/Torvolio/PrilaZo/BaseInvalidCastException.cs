@@ -1,0 +1,29 @@
+namespace Torvolio.PrilaZo
+{
+  using System;
+  using System.Reflection;
+
+  /// <summary>
+  /// Each subclass logs in its own constructor and passes log=false to its base, so each exception
+  /// is logged once.
+  /// </summary>
+  public class BaseInvalidCastException : BaseException
+  {
+    public BaseInvalidCastException () : this(String.Empty, null, Assembly.GetCallingAssembly (), true) {
+    }
+
+    public BaseInvalidCastException(String message)
+      : this(message, null, Assembly.GetCallingAssembly(), true) {
+    }
+
+    public BaseInvalidCastException(String message, Exception inner)
+      : this(message, inner, Assembly.GetCallingAssembly(), true) {
+    }
+
+    internal BaseInvalidCastException(String message, System.Exception inner, Assembly callingAssembly, bool log) : base(message, inner, callingAssembly, false) {
+      if (log) {
+        Logging.Log(null, this.Message, LoggingType.ExceptionThrown);
+      }
+    }
+  }
+}

@@ -1,0 +1,28 @@
+using System;
+
+namespace Torvolio.PrilaZo.IO {
+
+    /// <summary>
+    /// Unknown and Custom sit at 98 and 99, apart from the sequential range, so new types can be
+    /// added before them without overlap.
+    /// </summary>
+    public enum CyFileType {
+        Any,
+        Document,
+        Object,
+        Image,
+        Material,
+        Graphics2D,
+        Pattern,
+        Report,
+        ReportTemplate,
+        Text,
+        Video,
+        ObjectGroups,
+        Railings,
+        Fences,
+        PowerSymbols,
+        Unknown = 98,
+        Custom = 99,
+    }
+}

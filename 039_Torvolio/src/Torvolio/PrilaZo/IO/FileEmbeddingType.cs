@@ -1,0 +1,11 @@
+namespace Torvolio.PrilaZo.IO {
+    /// <summary>
+    /// Choices for when a referenced file is embedded.
+    /// </summary>
+    public enum FileEmbeddingType {
+        Never,
+        Always,
+        OnlyIfNotFound,
+        OnlyIfNotLocal,
+    }
+}

@@ -1,0 +1,12 @@
+using System;
+
+namespace Torvolio.PrilaZo.IO {
+
+    /// <summary>
+    /// Bit flags; values must stay powers of two so they can be combined.
+    /// </summary>
+    [Flags]
+    public enum FileTypeCategoryFlags {
+        AllowUseObjectSize = 1,
+    }
+}

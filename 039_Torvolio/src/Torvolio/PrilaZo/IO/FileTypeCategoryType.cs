@@ -1,0 +1,10 @@
+namespace Torvolio.PrilaZo.IO {
+    /// <summary>
+    /// Custom is fixed at 99, apart from the sequential built-in categories.
+    /// </summary>
+    public enum FileTypeCategoryType {
+        Backgrounds,
+        NormalMaps,
+        Custom = 99,
+    }
+}

@@ -1,0 +1,11 @@
+namespace Torvolio.PrilaZo.IO {
+    /// <summary>
+    /// Where a search path comes from.
+    /// </summary>
+    public enum PathLocation {
+        Catalog,
+        LocalUserPath,
+        UserDefinedPath,
+        HiddenPath,
+    }
+}

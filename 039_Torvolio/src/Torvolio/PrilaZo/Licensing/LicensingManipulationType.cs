@@ -1,0 +1,9 @@
+namespace Torvolio.PrilaZo.Licensing {
+    /// <summary>
+    /// Kinds of tampering reported to licensing code.
+    /// </summary>
+    public enum LicensingManipulationType {
+        RegistryManipulation,
+        SystemClockManipulation,
+    }
+}

@@ -1,0 +1,4 @@
+Partial Class Steuerelement
+    Inherits System.Windows.Forms.UserControl
+
+End Class

@@ -1,0 +1,61 @@
+using System;
+using System.Text;
+using System.Resources;
+using System.Drawing;
+
+namespace Torvolio.Plugins.Terrain
+{
+	#region Class Definitions
+
+	/// <summary>
+	/// Static access to the plug-in's string, image and GUID resources embedded in this assembly.
+	/// </summary>
+	public sealed class ResourceHelper
+	{
+		#region Members
+
+		// Reference the ResourceManagers
+		static ResourceManager	resManagerStrings;
+		static ResourceManager	resManagerImages;
+		static ResourceManager	resManagerGuids;
+
+		#endregion
+		
+		static ResourceHelper()
+		{
+			// Initialize the ResourceManagers
+
+			resManagerStrings = new ResourceManager ("Torvolio.PlugIns.Terrain.Resources.Strings", typeof (ResourceHelper).Assembly);
+			resManagerImages = new ResourceManager ("Torvolio.PlugIns.Terrain.Resources.Images", typeof (ResourceHelper).Assembly);
+			resManagerGuids	= new ResourceManager ("Torvolio.PlugIns.Terrain.Resources.Guids", typeof (ResourceHelper).Assembly);
+		}
+
+		#region Procedures
+
+		public static Bitmap LoadBitmap(string name)
+		{
+			Bitmap bmpLoaded;
+
+			// The loaded image is copied into a new Bitmap, so the caller owns an independent
+			// object.
+			bmpLoaded = new Bitmap ((Image) resManagerImages.GetObject (name));
+			return bmpLoaded;
+		}
+
+		public static string GetString(string name)
+		{
+			return resManagerStrings.GetString (name);
+		}
+
+		public static Guid GetGuid(string guidName)
+		{
+			// The resource string must be in a format Guid can parse; if it is missing or
+			// malformed, the Guid constructor throws.
+			return new Guid (resManagerGuids.GetString (guidName));
+		}
+
+		#endregion
+	}
+
+	#endregion
+}

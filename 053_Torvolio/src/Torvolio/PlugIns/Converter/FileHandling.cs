@@ -1,0 +1,26 @@
+using System;
+using System.Management;
+using System.Windows.Forms;
+
+using Torvolio.PlugIns.Converter.Resources;
+
+using CyCore;
+using CyGUI;
+
+using CyMath;
+
+using CyUtil;
+
+using Infragistics.Win;
+using Infragistics.Win.Misc;
+using Infragistics.Win.UltraWinEditors;
+
+namespace Torvolio.PlugIns.Converter
+{
+    internal enum FileHandling
+    {
+        Keep = 0,
+        Replace = 1,
+        Ask = 2,
+    }
+}

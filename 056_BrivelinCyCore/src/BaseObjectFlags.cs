@@ -1,0 +1,17 @@
+using System;
+
+namespace Brivelin.CyCore
+{
+    #region BaseObjectFlags enum
+
+    [Flags]
+    public enum BaseObjectFlags : uint
+    {
+        /// <summary>
+        /// Single bit value; further flags need distinct powers of two.
+        /// </summary>
+        ComplexRepresentation2D = 0x00000001
+    }
+
+    #endregion
+}

@@ -1,0 +1,56 @@
+using Brivelin.CyVisu;
+using Brivelin.CyVisu.Public;
+using System;
+
+using Brivelin.CySolid;
+using Brivelin.CyMath;
+
+namespace Brivelin.CyCore
+{
+	#region BoundsIntersectionType Enum
+	/// <summary>
+	///  This enum defines the relation of some object's bounds to the bounds of a mutator object.
+	/// </summary>
+	public enum BoundsIntersectionType
+	{
+		/// <summary>
+		///  The bounds don't intersect at all.
+		/// </summary>
+		None, 
+		/// <summary>
+		///  The bounds intersect partially
+		/// </summary>
+		Intersection, 
+		/// <summary>
+		///  The bounds completely contain the other bounds.
+		/// </summary>
+		Enclosure
+	}
+	#endregion
+
+	#region IMutatorObject Interface
+	/// <summary>
+	///  This interface describes an object which is able to cut out volumes of other objects during the 3d presentation.
+	/// </summary>
+	public interface IMutatorObject : System.IComparable, System.ICloneable, IBaseObject
+	{
+		/// <summary>
+		///  Checks if this mutator object should work in the context of its parent.
+		/// </summary>
+		bool IsObjectInScope(IMutatorTarget mutatorTarget);
+		/// <summary>
+		///  Gets the relation between this mutator bounds and the given ones.
+		/// </summary>
+		BoundsIntersectionType CheckBounds(IBounds targetBounds);
+		/// <summary>
+		///  Gets a solid for the cutting. This solid is completely inside the bounds of this mutator object.
+		/// </summary>
+		Solid GetSubtractionSolid();
+		/// <summary>
+		///  Gets the plane which is used to decide if objects are behind the mutator, which means they are cutout.
+		/// </summary>
+		Plane GetSubtractionPlane();
+
+    }
+	#endregion
+}

@@ -1,0 +1,776 @@
+using System;
+using System.Runtime.Serialization;
+
+using Brivelin.PrilaZo;
+using Brivelin.CyMath;
+using Brivelin.CyMath.Geo2D;
+using Brivelin.CyMath.Geo3D;
+using Brivelin.CyMath.Collections;
+using Brivelin.CyCore.Collections;
+using Brivelin.CyCore.Text;
+using Brivelin.CyCore.V2D;
+using Brivelin.CyGUI.Drawing;
+
+namespace Brivelin.CyCore.Measurement
+{
+	/// <summary>
+	/// Cumulative dimension: each label shows the running distance along the line from
+	/// cumulativeOrigin to a point on it. Points before the origin get negative values.
+	/// </summary>
+	[Serializable]
+	public class BMeasureCumulative : BMeasure, IChildTextProvider
+	{
+		Vector3 cumulativeOrigin;
+		Vector3List linePoints;
+		DoubleList labelValues;
+		Vector3List labelPositions;
+		V2DTextModifier[] labelModifiers;
+		/// <summary>
+		/// Two-point form. The crossing points between P1 and P2 are found from the drawing objects
+		/// the line intersects in the first 2D view found.
+		/// </summary>
+		public BMeasureCumulative(Document doc, IView view, bool viewSpecific, Vector3 p1, Vector3 p2, double distance, bool onLeftSide, MeasureCumulativeProperties properties, Vector3 cumulativeOrigin)
+			: base(doc, viewSpecific, p1, p2, distance, onLeftSide, MeasureType.CumulativeAuto, properties)
+		{
+			// A null origin falls back to a copy of P1, so the first label reads 0.
+			if (cumulativeOrigin != null)
+			{
+				this.cumulativeOrigin = cumulativeOrigin;
+			}
+			else
+			{
+				this.cumulativeOrigin = new Vector3(p1);
+			}
+			// CreateLines must run first, because CreateLabelTexts returns without making any text
+			// while linePoints is empty.
+			CreateLines();
+			CreateLabelTexts();
+		}
+		/// <summary>
+		/// Explicit-points form: the given points become the line points as they are, with no
+		/// intersection search.
+		/// </summary>
+		public BMeasureCumulative(Document doc, IView view, bool viewSpecific, Vector3List points, double distance, bool onLeftSide, MeasureCumulativeProperties properties, Vector3 cumulativeOrigin)
+			: base(doc, viewSpecific, points, distance, onLeftSide, MeasureType.CumulativeNPoints, properties)
+		{
+			if (cumulativeOrigin != null)
+			{
+				this.cumulativeOrigin = cumulativeOrigin;
+			}
+			else
+			{
+				this.cumulativeOrigin = new Vector3(points[0]);
+			}
+			CreateLines();
+			CreateLabelTexts();
+		}
+		/// <summary>
+		/// Copies only the origin; line points, values and positions are rebuilt lazily when first
+		/// drawn or queried.
+		/// </summary>
+		public BMeasureCumulative(BMeasureCumulative source)
+			: base(source)
+		{
+			cumulativeOrigin = source.cumulativeOrigin;
+		}
+		protected BMeasureCumulative(SerializationInfo info, StreamingContext context)
+			: base(info, context)
+		{
+			cumulativeOrigin = (Vector3)info.GetValue("CumulativeOrigin", typeof(Vector3));
+		}
+		/// <summary>
+		/// Restores linePoints from the stored Points if there are any. Otherwise they are
+		/// recomputed, which needs a 2D view to exist.
+		/// </summary>
+		public override void OnDeserializationFinished()
+		{
+			base.OnDeserializationFinished();
+			if (Points != null)
+			{
+				if (Points.Count > 0)
+				{
+					linePoints = new Vector3List(Points);
+					return;
+				}
+			}
+			CreateLines();
+		}
+		public override void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			base.GetObjectData(info, context);
+			info.AddValue("CumulativeOrigin", this.cumulativeOrigin);
+		}
+		public override void Insert2DRep(ViewMan2D viewMan)
+		{
+			// Draws only when the view-specific setting of the measure matches what the view
+			// prefers.
+			if (viewMan.PrefersViewSpecific && !IsViewSpecific || !viewMan.PrefersViewSpecific && IsViewSpecific) return;
+			ViewManSection viewManSection = viewMan as ViewManSection;
+			if (linePoints == null || linePoints.Count <= 0)
+			{
+				ComputeLinePoints(viewMan);
+				ComputeLabelPositions(viewMan);
+				// Capacity rather than Count is tested here, so an allocated but empty list still
+				// reaches the drawing code below.
+				if (linePoints == null || linePoints.Capacity <= 0)
+				{
+					return;
+				}
+			}
+			Vector2 vector = new Vector2(viewMan.WCtoViewManC(P1));
+			Vector2 vector2 = new Vector2(viewMan.WCtoViewManC(P2));
+			Vector2 vector3 = vector2.SubtractNormalized(vector);
+			Vector2 vector4 = vector3.Perpendiculared();
+			Vector2 vector5 = vector3.PerpendicularedRight();
+			Vector2 vector6;
+			Vector2 vector7;
+			if (OnLeftSide)
+			{
+				vector6 = vector.AddedToPoint(Distance, vector4);
+				vector7 = vector2.AddedToPoint(Distance, vector4);
+			}
+			else
+			{
+				vector6 = vector.AddedToPoint(Distance, vector5);
+				vector7 = vector2.AddedToPoint(Distance, vector5);
+			}
+			// The dimension line overshoots both ends by ExtensionLength along the P1-to-P2
+			// direction.
+			Vector3 vector8 = viewMan.ViewManCtoWC(new Vector3(vector6 + vector3.Inverted() * Props.ExtensionLength));
+			Vector3 vector9 = viewMan.ViewManCtoWC(new Vector3(vector7 + vector3 * Props.ExtensionLength));
+			if (viewManSection != null)
+			{
+				viewManSection.InsertLineSegmentNoClip(this, vector8, vector9, LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+			}
+			else
+			{
+				viewMan.InsertLineSegment(this, vector8, vector9, LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+			}
+			IVector3Enumerator enumerator = linePoints.GetEnumerator();
+			try
+			{
+				while (enumerator.MoveNext())
+				{
+					Vector3 current = enumerator.Current;
+					Vector2 vector10 = new Vector2(viewMan.WCtoViewManC(current));
+					Vector2 vector11 = new Vector2(vector10);
+					// Selection highlight strip: it starts 0.05 behind the point and is 0.1 wide
+					// across the line, reaching distanceToText forward.
+					vector11.AddToPoint(0.05, vector3.Inverted());
+					Poly2 poly = new Poly2();
+					poly.Points.Add(vector11.AddedToPoint(0.05, vector4));
+					poly.Points.Add(vector11.AddedToPoint(0.05, vector5));
+					poly.Points.Add(poly.Points[1].AddedToPoint(base.distanceToText, vector3));
+					poly.Points.Add(poly.Points[0].AddedToPoint(base.distanceToText, vector3));
+					poly.Closed = true;
+					viewMan.InsertPoly2(this, poly, LineProperties.Default, BMeasure.fillProps, V2DObjectBehaviorFlags.DrawSelectedOnly);
+					// Moves the point out to the dimension line, on the same side as the main
+					// line.
+					vector10.AddToPoint(Distance, OnLeftSide ? vector4 : vector5);
+					Vector3 firstPoint = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.GuideLength / 2.0, vector5)));
+					Vector3 secondPoint = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.GuideLength / 2.0, vector4)));
+					if (viewManSection != null)
+					{
+						viewManSection.InsertLineSegmentNoClip(this, firstPoint, secondPoint, Props.GuideLineProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+					}
+					else
+					{
+						viewMan.InsertLineSegment(this, firstPoint, secondPoint, Props.GuideLineProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+					}
+					if (Props.MarginStyle == MarginStyle.Line)
+					{
+						// Tick direction is the 45-degree diagonal between the line direction and
+						// its left normal.
+						Vector2 vector12 = vector10.AddedToPoint(Props.GuideLength / 2.0, vector3).AddedToPoint(Props.GuideLength / 2.0, vector4).SubtractNormalized(vector10);
+						Vector3 firstPoint2 = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.MarginLength / 2.0, vector12)));
+						Vector3 secondPoint2 = viewMan.ViewManCtoWC(new Vector3(vector10.AddedToPoint(Props.MarginLength / 2.0, vector12.Inverted())));
+						if (viewManSection != null)
+						{
+							viewManSection.InsertLineSegmentNoClip(this, firstPoint2, secondPoint2, Props.MarginLineProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+						}
+						else
+						{
+							viewMan.InsertLineSegment(this, firstPoint2, secondPoint2, Props.MarginLineProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+						}
+					}
+					else
+					{
+						// Non-line margin styles draw a 32-segment circle with diameter
+						// MarginLength.
+						Poly2 poly2 = new Circle2(vector10, Props.MarginLength / 2.0).Discretize(32);
+						if (viewManSection != null)
+						{
+							viewManSection.InsertPoly2ExNoClip(this, new Poly2Ex(poly2), LineProperties.Default, FillProperties.Empty, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+						}
+						else
+						{
+							viewMan.InsertPoly2Ex(this, new Poly2Ex(poly2), LineProperties.Default, FillProperties.Empty, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+						}
+					}
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+		}
+		public Vector3 GetAutoPosition(int childTextIndex)
+		{
+			if (linePoints == null)
+			{
+				CreateLines();
+			}
+			// CreateLines fills labelPositions only when a 2D view is found, so the list can still
+			// be null here.
+			if (labelPositions == null)
+			{
+				throw new BaseNullReferenceException("List of calculated label positions is null. Program flow error within BMeasureCumulative.cs.");
+			}
+			if (childTextIndex >= labelPositions.Count)
+			{
+				throw new BaseIndexOutOfRangeException("childTextIndex higher then list of label positions.");
+			}
+			return new Vector3(labelPositions[childTextIndex]);
+		}
+		public string GetAutoText(int childTextIndex)
+		{
+			if (labelValues == null)
+			{
+				ComputeLabelValues();
+			}
+			if (labelValues == null)
+			{
+				throw new BaseNullReferenceException("List of calculated label values is null. Program flow error within BMeasureCumulative.cs.");
+			}
+			if (labelValues.Count <= childTextIndex)
+			{
+				throw new BaseIndexOutOfRangeException("childTextIndex higher then list of label positions.");
+			}
+			double textValue = labelValues[childTextIndex];
+			string formatedText = Props.GetFormatedText(textValue);
+			// The parent's text modifier is handed to this label once, then cleared on the parent,
+			// so it applies to a single child text only.
+			if (Props.TextModifier != null && labelModifiers != null)
+			{
+				try
+				{
+					labelModifiers[childTextIndex] = Props.TextModifier;
+					Props.TextModifier = null;
+				}
+				catch (Exception ex)
+				{
+					Logging.Log(this, "Failed to copy text modifier and set parent text modifier to null", ex, LoggingType.Debug);
+				}
+			}
+			return formatedText;
+		}
+		/// <summary>
+		/// Folds the text angle into roughly (-pi/2, pi/2] so labels never read upside down.
+		/// Example: 200 degrees becomes 20 degrees.
+		/// </summary>
+		public double GetAutoAngle(int childTextIndex)
+		{
+			double num = Props.TextProps.Angle;
+			// The range [3pi/2, 2pi] wraps by a full turn, e.g. 300 degrees becomes -60 degrees.
+			// It keeps the text's direction, unlike the half-turn flips below.
+			if (num >= 4.71238898038469 && num <= 6.283185307179586)
+			{
+				num -= 6.283185307179586;
+			}
+			else if (num < -1.5707963267948966 || Util.NearEqual(num, -1.5707963267948966))
+			{
+				num += 3.141592653589793;
+			}
+			else if (num > 1.5707963267948966)
+			{
+				num -= 3.141592653589793;
+			}
+			return num;
+		}
+		public HAlignment GetAutoHAlign(int childTextIndex)
+		{
+			HAlignment result = HAlignment.Center;
+			if (Props.TextBehavior == TextBehavior.Top)
+			{
+				result = HAlignment.Left;
+			}
+			else
+			{
+				if (Props.TextBehavior == TextBehavior.Bottom)
+				{
+					result = HAlignment.Right;
+				}
+			}
+			return result;
+		}
+		public VAlignment GetAutoVAlign(int childTextIndex)
+		{
+			return VAlignment.Bottom;
+		}
+		public Brivelin.CyCore.V2D.V2DTextModifier GetAutoModifier(int childTextIndex)
+		{
+			Brivelin.CyCore.V2D.V2DTextModifier result = null;
+			if (labelModifiers != null)
+			{
+				if (labelModifiers.Length > childTextIndex)
+				{
+					try
+					{
+						result = labelModifiers[childTextIndex];
+					}
+					catch (Exception ex)
+					{
+						result = null;
+						Logging.Log(this, "Failed to get label modifier", ex, LoggingType.Debug);
+					}
+				}
+			}
+			return result;
+		}
+		/// <summary>
+		/// Uses the active 2D view if there is one, else the first view with a 2D map. The view
+		/// manager may stay null, and then the compute steps do nothing.
+		/// </summary>
+		public override void CreateLines()
+		{
+			ViewMan2D viewMan2D = null;
+			ViewMap2D viewMap2D = Application.ActiveViewMap as ViewMap2D;
+			if (viewMap2D == null)
+			{
+				IIViewEnumerator enumerator = Document.Views.GetEnumerator();
+				try
+				{
+					while (enumerator.MoveNext())
+					{
+						IView current = enumerator.Current;
+						viewMap2D = (current.ViewMap as ViewMap2D);
+						if (viewMap2D != null)
+						{
+							viewMan2D = (viewMap2D.ViewMan as ViewMan2D);
+							break;
+						}
+					}
+				}
+				finally
+				{
+					IDisposable disposable = enumerator as IDisposable;
+					if (disposable != null)
+					{
+						disposable.Dispose();
+					}
+				}
+			}
+			else
+			{
+				viewMan2D = (viewMap2D.ViewMan as ViewMan2D);
+			}
+			if (Type == MeasureType.CumulativeNPoints)
+			{
+				if (Points != null)
+				{
+					if (Points.Count > 0)
+					{
+						linePoints = new Vector3List(Points);
+					}
+				}
+				ComputeLabelPositions(viewMan2D);
+				return;
+			}
+			if (Type == MeasureType.CumulativeAuto)
+			{
+				ComputeLinePoints(viewMan2D);
+				ComputeLabelPositions(viewMan2D);
+			}
+		}
+		protected override void OnViewCreated(ViewEventArgs e)
+		{
+		}
+		void ComputeLinePoints(ViewMan2D viewMan)
+		{
+			if (viewMan == null)
+			{
+				return;
+			}
+			if (viewMan.PrefersViewSpecific && !IsViewSpecific)
+			{
+				return;
+			}
+			if (Type == MeasureType.CumulativeNPoints)
+			{
+				if (Points != null)
+				{
+					if (Points.Count > 0)
+					{
+						linePoints = new Vector3List(Points);
+					}
+				}
+				return;
+			}
+			// Intersections are searched in the first map of the view manager only, and only
+			// against objects on its active foil.
+			ViewMap2D viewMap2D = viewMan[0] as ViewMap2D;
+			if (viewMap2D == null)
+			{
+				return;
+			}
+			BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
+			Vector3List vector3List = new Vector3List();
+			Line3 line = new Line3(this.P1, this.P2);
+			BaseObjectCollList baseObjectCollList2 = viewMan.ObjectsIntersectedByLine(viewMap2D, line, null);
+			// With no intersection result, the line runs straight from P1 to P2 with no inner
+			// points.
+			if (baseObjectCollList2 == null)
+			{
+				linePoints = new Vector3List();
+				linePoints.Add(P1);
+				linePoints.Add(P2);
+				return;
+			}
+			IIBaseObjectEnumerator enumerator = baseObjectCollList2.GetEnumerator();
+			try
+			{
+				while (enumerator.MoveNext())
+				{
+					BaseObject baseObject = enumerator.Current;
+					if (baseObject.Foil == viewMap2D.ActiveFoil && baseObject is IMeasureIntersectionLinesProvider)
+					{
+						Vector3List vector3List2 = new Vector3List();
+						if (viewMap2D.GetMeasureIntersectionPoints(baseObject, line, vector3List2))
+						{
+							if (vector3List2.Count > 0)
+							{
+								vector3List.AddRange(vector3List2);
+							}
+							if (!baseObjectCollList.Contains(baseObject))
+							{
+								baseObjectCollList.Add(baseObject);
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+			Vector3List vector3List3 = new Vector3List();
+			Vector2 vector = new Vector2(viewMan.WCtoViewManC(this.P1));
+			Vector2 vector2 = new Vector2(viewMan.WCtoViewManC(this.P2));
+			// Selection sort by view-space distance from P1. Points that coincide with P1 or P2
+			// are dropped, because the ends are added explicitly below.
+			while (vector3List.Count > 0)
+			{
+				bool flag = false;
+				// Starting bound is the world-space length of P1 to P2. A point at least that far
+				// from P1 in view coordinates leaves num4 at -1, is never removed, and the loop
+				// does not end.
+				double num3 = P1.GetDistanceTo(P2);
+				int num4 = -1;
+				for (int i = 0; i < vector3List.Count; i++)
+				{
+					Vector2 vector3 = new Vector2(viewMan.WCtoViewManC(vector3List[i]));
+					flag = (vector3.NearEqual(vector) || vector3.NearEqual(vector2));
+					if (flag)
+					{
+						num4 = i;
+						break;
+					}
+					if (vector.GetDistanceTo(vector3) < num3)
+					{
+						num3 = vector.GetDistanceTo(vector3);
+						num4 = i;
+					}
+				}
+				if (num4 != -1)
+				{
+					if (!flag)
+					{
+						vector3List3.Add(vector3List[num4]);
+					}
+					vector3List.RemoveAt(num4);
+				}
+			}
+			vector3List3.RemoveDuplicates();
+			linePoints = new Vector3List();
+			linePoints.Add(P1);
+			linePoints.AddRange(vector3List3);
+			linePoints.Add(P2);
+			// Objects whose intersections were used become references of this measure.
+			enumerator = baseObjectCollList.GetEnumerator();
+			try
+			{
+				while (enumerator.MoveNext())
+				{
+					BaseObject baseObject = enumerator.Current;
+					if (!IsAlreadyReferenced(baseObject))
+					{
+						AddReferenceTo(baseObject);
+					}
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+		}
+		void CreateLabelTexts()
+		{
+			if (linePoints == null || linePoints.Count <= 0)
+			{
+				return;
+			}
+			ViewMan2D viewMan2D = null;
+			IView view = null;
+			ViewMap2D viewMap2D = Application.ActiveViewMap as ViewMap2D;
+			if (viewMap2D == null)
+			{
+				IIViewEnumerator enumerator = Document.Views.GetEnumerator();
+				try
+				{
+					while (enumerator.MoveNext())
+					{
+						IView current = enumerator.Current;
+						viewMap2D = (current.ViewMap as ViewMap2D);
+						if (viewMap2D != null)
+						{
+							viewMan2D = (viewMap2D.ViewMan as ViewMan2D);
+							view = current;
+							break;
+						}
+					}
+				}
+				finally
+				{
+					IDisposable disposable = enumerator as IDisposable;
+					if (disposable != null)
+					{
+						disposable.Dispose();
+					}
+				}
+			}
+			else
+			{
+				viewMan2D = (viewMap2D.ViewMan as ViewMan2D);
+				view = viewMap2D.View;
+			}
+			if (viewMan2D == null || view == null)
+			{
+				return;
+			}
+			ComputeLabelValues();
+			Vector2 vector = new Vector2(viewMan2D.WCtoViewManC(P1));
+			Vector2 vector2 = new Vector2(viewMan2D.WCtoViewManC(P2));
+			Vector2 vector3 = vector2.SubtractNormalized(vector);
+			bool onLeftSide = OnLeftSide;
+			if (onLeftSide)
+			{
+				vector3.Perpendicular();
+			}
+			else
+			{
+				vector3.PerpendicularRight();
+			}
+			// The side is flipped when P1 lies right of or above P2. Labels then sit on a
+			// consistent side whichever way the line was drawn.
+			if (vector.x > vector2.x || vector.y > vector2.y)
+			{
+				onLeftSide = !onLeftSide;
+			}
+			double num = Props.TextProps.Angle;
+			// The label is rotated a quarter turn so it runs across the dimension line. The result
+			// is folded with the same rule as GetAutoAngle.
+			num += (onLeftSide ? -1.5707963267948966 : 1.5707963267948966);
+			if (num >= 4.71238898038469 && num <= 6.283185307179586)
+			{
+				num -= 6.283185307179586;
+			}
+			else if (num < -1.5707963267948966 || Util.NearEqual(num, -1.5707963267948966))
+			{
+				num += 3.141592653589793;
+			}
+			else if (num > 1.5707963267948966)
+			{
+				num -= 3.141592653589793;
+			}
+			// This writes back to the shared text properties, so every call rotates the stored
+			// angle again.
+			Props.TextProps.Angle = num;
+			int num2 = 0;
+			IVector3Enumerator enumerator2 = linePoints.GetEnumerator();
+			try
+			{
+				while (enumerator2.MoveNext())
+				{
+					Vector3 current = enumerator2.Current;
+					Vector2 vector4 = new Vector2(viewMan2D.WCtoViewManC(current));
+					vector4.AddToPoint(Distance, vector3);
+					// Child texts are indexed 0..n-1 in linePoints order, and that index is used
+					// by the GetAuto* methods.
+					BMeasureText measureText = new BMeasureText(Document, this, view, new TextProperties(Props.TextProps), num2);
+					measureText.Transformation.Reset();
+					measureText.Transformation.MoveTo(viewMan2D.ViewManCtoWC(new Vector3(vector4)));
+					num2++;
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator2 as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+		}
+		void ComputeLabelValues()
+		{
+			if (linePoints == null || linePoints.Count <= 0)
+			{
+				return;
+			}
+			if (labelValues == null)
+			{
+				labelValues = new DoubleList();
+			}
+			else
+			{
+				labelValues.Clear();
+			}
+			double num = 0.0;
+			labelValues.Add(num);
+			int num2 = 1;
+			while (num2 < linePoints.Count)
+			{
+				// Once the origin is met, values are rebuilt: negative going back toward P1,
+				// positive going on. Example: with points at 0, 3, 5 and origin at 3, the values
+				// are -3, 0, 2.
+				if (cumulativeOrigin.NearEqual(linePoints[num2]))
+				{
+					num = 0.0;
+					int num3 = num2;
+					double[] array = new double[linePoints.Count];
+					array[num2] = 0.0;
+					while (num2 > 0)
+					{
+						double num4 = (linePoints[num2] - linePoints[num2 - 1]).Length;
+						num -= num4;
+						array[num2 - 1] = num;
+						num2--;
+					}
+					num2 = num3 + 1;
+					num = 0.0;
+					while (num2 < linePoints.Count)
+					{
+						double num5 = (linePoints[num2] - linePoints[num2 - 1]).Length;
+						num += num5;
+						array[num2] = num;
+						num2++;
+					}
+					labelValues.Clear();
+					labelValues.AddRange(array);
+					break;
+				}
+				num += (linePoints[num2] - linePoints[num2 - 1]).Length;
+				labelValues.Add(num);
+				num2++;
+			}
+			// One modifier slot per label. This array is reset on every recompute, so handed-over
+			// modifiers are lost.
+			labelModifiers = new V2DTextModifier[labelValues.Count];
+		}
+		void ComputeLabelPositions(ViewMan2D viewMan)
+		{
+			if (viewMan == null)
+			{
+				return;
+			}
+			if (labelPositions == null)
+			{
+				labelPositions = new Vector3List();
+			}
+			labelPositions.Clear();
+			Vector2 vector = new Vector2(viewMan.WCtoViewManC(P1));
+			Vector2 vector2 = new Vector2(viewMan.WCtoViewManC(P2));
+			Vector2 vector3 = vector2.SubtractNormalized(vector);
+			bool onLeftSide = OnLeftSide;
+			if (onLeftSide)
+			{
+				vector3.Perpendicular();
+			}
+			else
+			{
+				vector3.PerpendicularRight();
+			}
+			if (vector.x > vector2.x || vector.y > vector2.y)
+			{
+				onLeftSide = !onLeftSide;
+			}
+			// Labels move half a guide length off the dimension line. The sign depends on text
+			// behavior and the effective side, and Middle centres them.
+			double num = Props.GuideLength / 2.0;
+			if (Props.TextBehavior == TextBehavior.Top && !onLeftSide)
+			{
+				num *= -1.0;
+			}
+			else
+			{
+				if (Props.TextBehavior == TextBehavior.Top && onLeftSide)
+				{
+					num *= 1.0;
+				}
+				else
+				{
+					if (Props.TextBehavior == TextBehavior.Bottom && !onLeftSide)
+					{
+						num *= 1.0;
+					}
+					else
+					{
+						if (Props.TextBehavior == TextBehavior.Bottom && onLeftSide)
+						{
+							num *= -1.0;
+						}
+						else
+						{
+							if (Props.TextBehavior == TextBehavior.Middle)
+							{
+								num = 0.0;
+							}
+						}
+					}
+				}
+			}
+			IVector3Enumerator enumerator = linePoints.GetEnumerator();
+			try
+			{
+				while (enumerator.MoveNext())
+				{
+					Vector3 current = enumerator.Current;
+					Vector2 vector4 = new Vector2(viewMan.WCtoViewManC(current));
+					vector4.AddToPoint(Distance, vector3);
+					vector4.AddToPoint(num, vector3);
+					labelPositions.Add(viewMan.ViewManCtoWC(new Vector3(vector4)));
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+		}
+	}
+}

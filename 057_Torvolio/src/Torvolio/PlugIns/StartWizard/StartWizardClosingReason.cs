@@ -1,0 +1,33 @@
+namespace Torvolio.PlugIns.StartWizard
+{
+    /// <summary>
+    /// Representing the state the StartWizard exits
+    /// </summary>
+    enum StartWizardClosingReason
+    {
+        /// <summary>
+        /// The user has request to run the videos
+        /// </summary>
+        RunVideos,
+
+        /// <summary>
+        /// A project of the list has been chosen to be loaded 
+        /// </summary>
+        LoadProject,
+
+        /// <summary>
+        /// The new project wizard shall run
+        /// </summary>
+        ProjectWizard,
+
+        /// <summary>
+        /// The new roof wizard shall run
+        /// </summary>
+        RoofSectionWizard,
+
+        /// <summary>
+        /// The user has cancelled the dialog
+        /// </summary>
+        Cancel,
+    }
+}

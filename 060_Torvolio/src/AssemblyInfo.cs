@@ -1,0 +1,3 @@
+using System.Reflection;
+
+[assembly: AssemblyVersion("10.0.6.0")]

@@ -1,0 +1,15 @@
+using Brivelin.WelneRel.Controls;
+
+namespace Brivelin.CaltaRa.Elements.Wiring
+{
+    /// <summary>
+    /// Fixes the base combo box's item type to string entries.
+    /// </summary>
+    public class WireComboBox : UniqueObjectComboBox<string>
+    {
+        public WireComboBox()
+        {
+
+        }
+    }
+}

@@ -1,0 +1,252 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+using System.Runtime.Serialization;
+
+using Torvolio.CaltaRa.Elements.RoomSketch;
+using Torvolio.CaltaRa.Elements.RoomSketch.Rect;
+using Torvolio.CaltaRa.Repository;
+using Torvolio.CaltaRa.Repository.Wall;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CaltaRa.Elements.Wall;
+using Torvolio.CaltaRa.Elements.Wall.FacadeGrid;
+using Torvolio.CaltaRa.Prices;
+using Torvolio.CaltaRa.Resources;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Dimensioning;
+using Torvolio.CyCore.Grids;
+using Torvolio.CyCore.Material;
+using Torvolio.CyCore.Editing;
+using Torvolio.CyCore.Editing.AssignProperties;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Hatchures;
+using Torvolio.CyCore.Math;
+using Torvolio.CyCore.Properties;
+using Torvolio.CyCore.Quantities;
+using Torvolio.CyCore.Queries;
+using Torvolio.CyCore.Queries.ObjectQueryProgram;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyCore.Visu;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyGUI.UserInterface;
+using Torvolio.CyGUI.Windows;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.StaticMathLib;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.CyVisu.Geo3D;
+using Torvolio.CyVisu.Public;
+using UserInterfaceStrings = Torvolio.CaltaRa.Resources.UserInterfaceStrings;
+using Bool = Torvolio.CyMath.Bool;
+using Torvolio.CaltaRa.Exceptions;
+using Torvolio.CaltaRa.Util;
+
+namespace Torvolio.CaltaRa.Elements
+{
+    /// <summary>
+    /// Wall that carries a facade grid. While a grid object with gridGuid exists in the document,
+    /// the plain wall plan drawing and the 3D node are suppressed in favour of the grid.
+    /// </summary>
+    [Serializable]
+    public class FacadeWall : BaseWall, IFrontViewRepresentable
+    {
+        Guid gridGuid;
+
+        BViewFront2D viewFoil;
+        public FacadeWall(Torvolio.CyCore.Document doc, IAECModelNode parentNode, Vector3 p1, Vector3 p2, double ll, double ul,
+            IList propsList) : base( doc, parentNode, p1, p2, ll, ul, propsList) {}
+
+        public FacadeWall(FacadeWall source) : base(source) {}
+
+        protected FacadeWall(SerializationInfo info, StreamingContext context) : base(info, context) {
+            // gridGuid is only stored from object version 4 on. Older files leave it as
+            // Guid.Empty.
+            if (ObjectVersion > 3) {
+                gridGuid = (Guid)info.GetValue("gridGuid", typeof(Guid));
+            }
+        }
+
+        public override void Insert2DRep(ViewMan2D viewMan) {
+
+
+            // The base wall representation is drawn only when no grid object with this guid is
+            // found.
+            if (Document.FindBaseObjectByGuid(gridGuid) == null) {
+                base.Insert2DRep(viewMan);
+            }
+
+            // A zero-length center line draws nothing further.
+            if(centerLine.p1.GetDistanceTo(centerLine.p2).NearZero()) {
+                return;
+            }
+
+            if (viewMan is ViewManTopView) {
+                // An invisible center line still gives the wall stretch handles in plan.
+                viewMan.InsertLineSegment(this, centerLine.p1, centerLine.p2, LineProperties.Empty, V2DObjectBehaviorFlags.StretchHandle);
+
+                LineProperties lineProperties = new LineProperties {
+                                                                            PenStyle =
+                                                                                PenStyle.DashDotDash
+                                                                        };
+
+                // Wall sides 0 and 2 are outlined dash-dot-dash. Degenerate segments are skipped.
+                foreach (WallSegment wallSegment in wallSides[0].Segments) {
+                    if (!wallSegment.p1.NearEqual(wallSegment.p2)) {
+                        viewMan.InsertLineSegment(this, wallSegment.p1, wallSegment.p2, lineProperties,
+                            V2DObjectBehaviorFlags.Seelectable);
+                    }
+                }
+
+                foreach (WallSegment wallSegment in wallSides[2].Segments) {
+                    if (!wallSegment.p1.NearEqual(wallSegment.p2)) {
+                        viewMan.InsertLineSegment(this, wallSegment.p1, wallSegment.p2, lineProperties,
+                            V2DObjectBehaviorFlags.Seelectable);
+                    }
+                }
+            }
+        }
+
+        public override ISceneNode GetVisualizationObject() {
+            var node = base.GetVisualizationObject();
+            // The setter always forces true, so the wall is rendered transparent in every case.
+            TransparentVisualization = true;
+            node.Visible = Document.FindBaseObjectByGuid(gridGuid) == null;
+            
+            return node;
+        }
+
+        /// <summary>
+        /// The clone keeps the grid link but gets a new guid and its own visualization material
+        /// instances.
+        /// </summary>
+        public override object Clone() {
+            var facade = new FacadeWall(this);
+            facade.objectGuid = Guid.NewGuid();
+            facade.gridGuid = this.gridGuid;
+            facade.Props.Materials.CloneOrInstantiateVisuMaterials();
+            facade.Props.Materials.UpdateVisuMaterials(facade.visualizationMaterials);
+            return facade;
+        }
+
+        public override object CloneUndo() {
+            return new FacadeWall(this);
+        }
+
+        public override string GetTypeName(TypeNameCase nameCase) {
+            switch (nameCase) {
+                case TypeNameCase.Singular: return Resources.ResourceHelper.GetString("strFacadeWallSingular");
+                case TypeNameCase.Plural: return Resources.ResourceHelper.GetString("strFacadeWallPlural");
+                case TypeNameCase.Genitive: return Resources.ResourceHelper.GetString("strFacadeWallGenitive");
+                default: return base.GetTypeName(nameCase);
+            }
+        }
+
+        public override IList PreparePageDialog(CyDialogPageArgs args) {
+
+            if (args == null) {
+                return null;
+            }
+
+            args.PageDialog.Text = Resources.ResourceHelper.GetString("strFacadeWallSingular");
+
+            IList stripDialog = this.AddDialogPages(args);
+
+            args.PageDialog.DataEventHandling = PageEventHandlingType.OnDeactivation;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FinalizeForAccept | PageEventHandlingType.OnActivation;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+
+            return stripDialog;
+        }
+
+        public Guid GridGuid {
+            get { return gridGuid; }
+            set { gridGuid = value; }
+        }
+
+        public override void GetObjectData(SerializationInfo info, StreamingContext context) {
+            // The version is set before base serialization so the written version matches the
+            // gridGuid field added after it.
+            ObjectVersion = 4;
+
+            base.GetObjectData(info, context);
+            info.AddValue("gridGuid", gridGuid);
+        }
+
+
+
+        public override bool IsInsertionWall {
+            get { return true; }
+        }
+
+        public FacadeWallGridProperties FacadeProps {
+            get { return objectProps.GetTypedObject(typeof(FacadeWallGridProperties), true) as FacadeWallGridProperties; }
+        }
+
+        public IFrontViewRepresentable FassadeElement {
+            // The first child that can draw itself in front view. Every facade member delegates to
+            // it and falls back when there is none.
+            get { return Children.Cast<IAECElement>().Where(b => b is IFrontViewRepresentable).Cast<IFrontViewRepresentable>().FirstOrDefault(); }
+        }
+
+        #region IFrontViewRepresentable
+
+
+        public override bool TransparentVisualization {
+            get { return base.TransparentVisualization; }
+            set {
+                base.TransparentVisualization = true;
+            }
+        }
+
+        public List<FrontViewDisplayItem> GetDisplayList(ViewManFrontView viewMan) {
+            if(FassadeElement == null) return new List<FrontViewDisplayItem>();
+            return FassadeElement.GetDisplayList(viewMan);
+        }
+
+        public BBox3 DisplaySize {
+            get { 
+                if(FassadeElement == null)
+                return DisplaySize;
+                
+                return FassadeElement.DisplaySize; }
+        }
+
+        public List<MeasureDisplayItem> MeasureDisplayList {
+            get {
+                if (FassadeElement == null) return new List<MeasureDisplayItem>();
+                return FassadeElement.MeasureDisplayList;
+            }
+        }
+
+        public BaseObject InsertionObject {
+            get {
+                if (FassadeElement == null) return this;
+                return FassadeElement.InsertionObject ?? this;
+            }
+            set {
+                // There is no null guard here, unlike the getter, so setting it requires a
+                // front-view child.
+                FassadeElement.InsertionObject = value;
+            }
+        }
+
+        public string PlaneName {
+            get {
+                if (String.IsNullOrEmpty(Props.ObjectName))
+                    return Resources.ResourceHelper.GetString("strFacadeWallSingular");
+                else
+                    return Props.ObjectName;
+            }
+        }
+
+        public BViewFront2D ViewFoil {
+            get { return viewFoil; }
+            set { viewFoil = value; }
+        }
+
+        #endregion
+    }
+}

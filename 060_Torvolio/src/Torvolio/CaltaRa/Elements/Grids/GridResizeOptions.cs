@@ -1,0 +1,15 @@
+namespace Torvolio.CaltaRa.Elements.Grids
+{
+    /// <summary>
+    /// Choices for how grid cells are resized; the spelling of ResizeBefor is part of the name and
+    /// must be kept.
+    /// </summary>
+    public enum GridResizeOptions
+    {
+        ResizeBefor,
+        ResizeAfter,
+        FitAll,
+        ResizeAll,
+        ResizeNothing,
+    }
+}

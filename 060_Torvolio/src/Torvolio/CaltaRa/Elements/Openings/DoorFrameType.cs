@@ -1,0 +1,12 @@
+namespace Torvolio.CaltaRa.Elements.Openings
+{
+	/// <summary>
+	/// Values are declared in order, so None is the default value 0.
+	/// </summary>
+	public enum DoorFrameType
+	{
+		None,
+		Block,
+		Enclosing
+	}
+}

@@ -1,0 +1,13 @@
+using Torvolio.CaltaRa.Elements.Wall;
+
+namespace Torvolio.CaltaRa.Elements.Openings
+{
+    /// <summary>
+    /// Element the hole is cut into.
+    /// </summary>
+    public enum HoleType
+    {
+        Wall,
+        Ceiling
+    }
+}

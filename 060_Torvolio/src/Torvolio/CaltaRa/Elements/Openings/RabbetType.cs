@@ -1,0 +1,12 @@
+namespace Torvolio.CaltaRa.Elements.Openings
+{
+	/// <summary>
+	/// Side on which the rabbet lies; None is the default value 0.
+	/// </summary>
+	public enum RabbetType
+	{
+		None,
+		Inside,
+		Outside
+	}
+}

@@ -1,0 +1,13 @@
+namespace Torvolio.CaltaRa.Elements.Openings
+{
+	/// <summary>
+	/// Values are declared in order, so None is the default value 0.
+	/// </summary>
+	public enum ShutterType
+	{
+		None,
+		Support,
+		Lintel,
+		Porch
+	}
+}

@@ -1,0 +1,15 @@
+using System;
+
+namespace Torvolio.CaltaRa.Elements.Railing
+{
+    /// <summary>
+    /// Bit flags without a zero member; WithPoles is 1, AtBeginning is 2 and AtEnd is 4.
+    /// </summary>
+    [Flags]
+	public enum PoleSettings
+	{
+		WithPoles = 1 << 0,
+		AtBeginning = 1 << 1,
+		AtEnd = 1 << 2
+	}
+}

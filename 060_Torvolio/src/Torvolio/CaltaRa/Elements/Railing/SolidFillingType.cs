@@ -1,0 +1,13 @@
+namespace Torvolio.CaltaRa.Elements.Railing
+{
+    /// <summary>
+    /// Shape of a solid filling; Rectangle is the default value 0.
+    /// </summary>
+    public enum SolidFillingType
+    {
+        Rectangle,
+        Ellipse,
+        CrossBars,
+        Object3D
+    }
+}

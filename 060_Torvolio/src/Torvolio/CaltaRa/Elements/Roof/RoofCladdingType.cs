@@ -1,0 +1,17 @@
+using Torvolio.CaltaRa.Model;
+
+namespace Torvolio.CaltaRa.Elements.Roof
+{
+    /// <summary>
+    /// Cladding material kinds; Tile is the default value 0.
+    /// </summary>
+    public enum RoofCladdingType
+    {
+        Tile,
+        CrownTile,
+        Slat,
+        StandingSeam,
+        CorrugatedSheet,
+        Trapeze
+    }
+}

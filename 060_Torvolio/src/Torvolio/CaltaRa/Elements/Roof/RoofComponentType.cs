@@ -1,0 +1,28 @@
+using Torvolio.CyCore;
+using Torvolio.CyCore.Clone;
+using Torvolio.CyCore.Document;
+using Torvolio.CyCore.Data;
+using Torvolio.CyCore.Undo;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyCore.Utility;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.TransactionMatrix;
+
+namespace Torvolio.CaltaRa.Elements.Roof
+{
+    /// <summary>
+    /// Rafter is 0 and CollarBeam is 1, and then the values jump to 3. Value 2 is not used, so keep
+    /// the explicit numbers if you reorder members.
+    /// </summary>
+    public enum RoofComponentType
+    {
+        Rafter,
+        CollarBeam,
+        CentrePurlin = 3,
+        RidgePurlin = 4,
+        HipValleyRafter = 5,
+        CollarBoard = 6,
+    }
+}

@@ -1,0 +1,17 @@
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+
+namespace Torvolio.CaltaRa.Elements.Roof
+{
+	/// <summary>
+	/// Kinds of roof edge whose length is measured.
+	/// </summary>
+	public enum RoofLengthType
+	{
+		EavesLength,
+		RidgeLength,
+		VergeLength,
+		AngleLength,
+		ValleyLength,
+	}
+}

@@ -1,0 +1,19 @@
+namespace Torvolio.CaltaRa.Elements.Roof
+{
+    /// <summary>
+    /// Roof section shapes, with dormer wing shapes at the end.
+    /// </summary>
+    public enum RoofSectionType
+    {
+        Hipped,
+        Mansard,
+        MansardEx,
+        GableEnd,
+        HippedGableEnd,
+        HippedGableEndWithHole,
+        DormerTriangleWing,
+        DormerTrapezWing,
+        DormerArcWing,
+        DormerEyebrowWing,
+    }
+}

@@ -1,0 +1,18 @@
+namespace Torvolio.CaltaRa.Elements.RoofPanels
+{
+    /// <summary>
+    /// Gibt an, ob das Paneel längs oder quer ausgerichtet ist.
+    /// </summary>
+    public enum PanelOrientation
+    {
+        /// <summary>
+        /// Hochkant
+        /// </summary>
+        Portrait = 1,
+
+        /// <summary>
+        /// Querformat
+        /// </summary>
+        Landscape = 2
+    }
+}

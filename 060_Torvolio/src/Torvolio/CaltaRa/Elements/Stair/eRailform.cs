@@ -1,0 +1,13 @@
+namespace Torvolio.CaltaRa.Elements.Stair
+{
+	/// <summary>
+	/// None is the default zero value, so an unset field means no railing.
+	/// </summary>
+	public enum eRailform
+	{
+		None,
+		Type01,
+		Type02,
+		Type03
+	}
+}

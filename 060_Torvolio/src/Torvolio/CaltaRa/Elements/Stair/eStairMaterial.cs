@@ -1,0 +1,16 @@
+namespace Torvolio.CaltaRa.Elements.Stair
+{
+	/// <summary>
+	/// Identifies which stair part a material is assigned to.
+	/// </summary>
+	public enum eStairMaterial
+	{
+		Handrail,
+		Newel,
+		Staves,
+		Covering,
+		Steps,
+		Stringboard,
+		Flightpanel
+	}
+}

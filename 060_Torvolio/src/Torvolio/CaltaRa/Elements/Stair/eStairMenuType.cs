@@ -1,0 +1,12 @@
+namespace Torvolio.CaltaRa.Elements.Stair
+{
+	/// <summary>
+	/// Stair layout offered in the menu; declaration order fixes the underlying values.
+	/// </summary>
+	public enum eStairMenuType
+	{
+		StraightStairCase,
+		AngleStairCase,
+		LandingStairCase
+	}
+}

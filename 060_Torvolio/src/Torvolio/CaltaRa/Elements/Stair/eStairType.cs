@@ -1,0 +1,13 @@
+namespace Torvolio.CaltaRa.Elements.Stair
+{
+	/// <summary>
+	/// Pairs construction kind (wooden or solid) with whether the element is a flight or a landing.
+	/// </summary>
+	public enum eStairType
+	{
+		WoodenStaircase,
+		SolidStaircase,
+		WoodenLanding,
+		SolidLanding
+	}
+}

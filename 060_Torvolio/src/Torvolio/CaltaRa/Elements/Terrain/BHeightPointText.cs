@@ -1,0 +1,103 @@
+using System;
+using System.Collections.Generic;
+using System.Text;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Text;
+using System.Windows.Forms;
+using Torvolio.CyCore.Base;
+using Torvolio.CyCore.Axis.Rules;
+using System.Runtime.Serialization;
+using Torvolio.CyCatalog.BaseIfc.CatalogEntries;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Exceptions;
+using Torvolio.CyCore.Undo;
+using Torvolio.CyCore.Visitors;
+using Torvolio.CyCore.Attributes;
+using Torvolio.CyGUI.Gripping;
+using Torvolio.CyCatalog.DB;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore.Ifc;
+using Torvolio.Ifc.StepParser.IO.Schema;
+using Torvolio.Ifc.Document;
+using Torvolio.Ifc.Generated.Entities;
+using Torvolio.Ifc.Generated.ValueTypes;
+using Torvolio.CyGUI.Base;
+using Torvolio.ccUtil.UnitsWrapper;
+using Torvolio.ccUtil.Localization;
+using Torvolio.ccUtil.Serialization;
+
+namespace Torvolio.CaltaRa.Elements.Terrain
+{
+	/// <summary>
+	/// Special ChildText used for terrain height points
+	/// </summary>
+	[Serializable]
+	public class BHeightPointText : Torvolio.CyCore.Text.BChildText, IForbiddenFoilsProvider
+	{		
+		#region constructors
+		
+		public BHeightPointText(Torvolio.CyCore.Document doc, Torvolio.CyCore.BaseObject parentObject, Torvolio.CyCore.IView view, TextProperties properties)
+			: base(doc, parentObject, view, properties, true, typeof(BHeightPointText), 0)
+		{}
+		
+		public BHeightPointText(BHeightPointText source) : base(source) {}
+		
+		//deserialization ctor
+		protected BHeightPointText(SerializationInfo b, StreamingContext c) : base(b, c) {}
+
+		public override object Clone()
+		{
+			BHeightPointText clone = new BHeightPointText(this);
+			// Clone gives the copy a new objectGuid so it can exist as a separate object beside
+			// its source.
+			clone.objectGuid = System.Guid.NewGuid();
+			return clone;
+		}
+
+		/// <summary>
+		/// Unlike Clone, the undo copy keeps the source's objectGuid, so restoring it brings back
+		/// the same object identity.
+		/// </summary>
+		public override object CloneUndo()
+		{
+			return new BHeightPointText(this);
+		}
+		
+		public override string GetTypeName(TypeNameCase nameCase)
+		{
+			switch (nameCase) 
+			{
+				case TypeNameCase.Nominative: return ResourceHelper.GetString("strTerrainHeightTextSingular");
+				case TypeNameCase.Nominative_Plural: return ResourceHelper.GetString("strTerrainHeightPlural");
+				case TypeNameCase.Genitive: return ResourceHelper.GetString("strTerrainHeightGenitive");
+				// Other cases fall back to the base class's type name.
+				default: return base.GetTypeName(nameCase);
+			}
+		}
+		#endregion
+
+		#region methods
+
+		/// <summary>
+		/// Adds nothing beyond the base handling.
+		/// </summary>
+		protected override void OnAppliedData(AppliedDataEventArgs eventArgs)
+		{
+			base.OnAppliedData( eventArgs );
+		}
+		
+		#endregion
+		#region properties
+		/// <summary>
+		/// Static, so it reports no snapping for the type as a whole rather than per instance.
+		/// </summary>
+		public static SnapOptions SnapOptions 
+		{ get { return SnapOptions.None; } }
+
+		/// <summary>
+		/// Each read returns a new list, so a caller changing it does not affect later reads.
+		/// </summary>
+		public List<System.Type> ForbiddenFoils => new List<Type> { typeof(BFoilAEC) };
+		#endregion
+	}
+}

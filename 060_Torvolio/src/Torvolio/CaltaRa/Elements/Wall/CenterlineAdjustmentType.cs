@@ -1,0 +1,13 @@
+namespace Torvolio.CaltaRa.Elements.Wall
+{
+	/// <summary>
+	/// Reference line a wall is aligned to; Layer aligns to a wall layer.
+	/// </summary>
+	public enum CenterlineAdjustmentType
+	{
+		Axis,
+		Outside,
+		Inside,
+		Layer
+	}
+}

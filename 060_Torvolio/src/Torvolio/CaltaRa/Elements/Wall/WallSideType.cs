@@ -1,0 +1,17 @@
+using System.Runtime.CompilerServices;
+using Torvolio.CyMath;
+
+namespace Torvolio.CaltaRa.Elements.Wall
+{
+	/// <summary>
+	/// Order runs Right, Rear, Left, Front; code that relies on these integer values depends on
+	/// this order.
+	/// </summary>
+	public enum WallSideType
+	{
+		Right,
+		Rear,
+		Left,
+		Front
+	}
+}

@@ -1,0 +1,11 @@
+namespace Torvolio.CaltaRa.Elements
+{
+	/// <summary>
+	/// Whether a wall area is measured at the contact face or over the surface.
+	/// </summary>
+	public enum WallAreaType
+	{
+		ContactArea,
+		SurfaceArea
+	}
+}

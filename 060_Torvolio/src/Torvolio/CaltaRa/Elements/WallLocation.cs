@@ -1,0 +1,9 @@
+namespace Torvolio.CaltaRa.Elements
+{
+    public enum WallLocation
+    {
+        Front,
+        Left,
+        Right
+    }
+}

@@ -1,0 +1,25 @@
+namespace Torvolio.CaltaRa.Elements
+{
+    /// <summary>
+    /// Wall types are handled specially in building creation when the
+    /// "automatic connections" setting is on.
+    /// </summary>
+    public enum WallType
+    {
+        /// <summary>
+        /// Outer is the default value 0. The values follow the declared order, so new members go at
+        /// the end.
+        /// </summary>
+        Outer,
+        CarryingInner,
+        NotCarryingInner,
+        LightWeight,
+        Moveable,
+        DivideRoom,
+        Dormer,
+        UnderBeam,
+        UpstandBeam,
+        FacadeElements,
+        StripFoundation
+    }
+}

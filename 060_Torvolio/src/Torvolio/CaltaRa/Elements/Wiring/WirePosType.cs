@@ -1,0 +1,14 @@
+namespace Torvolio.CaltaRa.Elements.Wiring
+{
+	/// <summary>
+	/// Center is the default zero value.
+	/// </summary>
+	public enum WirePosType
+	{
+		Center,
+		Left,
+		Top,
+		Right,
+		Bottom
+	}
+}

@@ -1,0 +1,12 @@
+namespace Torvolio.CaltaRa.Elements
+{
+	/// <summary>
+	/// Center is the default value 0.
+	/// </summary>
+	public enum eStairSide
+	{
+		Center,
+		Left,
+		Right
+	}
+}

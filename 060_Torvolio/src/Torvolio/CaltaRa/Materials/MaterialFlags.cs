@@ -1,0 +1,15 @@
+using System;
+
+namespace Torvolio.CaltaRa.Materials
+{
+	/// <summary>
+	/// Bit flags: values must stay powers of two so they can combine.
+	/// </summary>
+	[Flags]
+	public enum MaterialFlags
+	{
+		None = 0,
+		NoDialogPage2D = 1,
+		NoDialogPage3D = 2
+	}
+}

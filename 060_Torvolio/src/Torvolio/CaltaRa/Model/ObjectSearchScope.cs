@@ -1,0 +1,15 @@
+namespace Torvolio.CaltaRa.Model
+{
+	/// <summary>
+	/// Range of objects a search covers, from the whole document down to one given object.
+	/// </summary>
+	public enum ObjectSearchScope
+	{
+		Document,
+		Environment,
+		CurrentBuilding,
+		CurrentStory,
+		CurrentFoil,
+		GivenObject
+	}
+}

@@ -1,0 +1,19 @@
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+
+namespace Torvolio.CaltaRa.Model
+{
+	/// <summary>
+	/// Reference heights within a story that elements can attach to.
+	/// </summary>
+	public enum StoryLevelType
+	{
+		UnfinishedFloor,
+		FinishedFloor,
+		FinishedCeiling,
+		UnfinishedCeiling,
+		StoryTopLevel,
+		FinishedFloorEvenWithoutRoom
+	}
+}

@@ -1,0 +1,104 @@
+using System;
+
+namespace Torvolio.CyGUI.Base
+{
+	public enum DialogChangeReason
+	{
+		Unknown,
+		VisualParamChanged,
+		VisualSubParamChanged,
+		NonVisualParamChanged,
+		MaterialChanged,
+		TextureTransformed,
+		VisualHelperChanged,
+		ApplyData,
+		FinishingDialog
+	}
+
+	/// <summary>
+	/// Bit flags that may be combined. The values skip 8, 128, 1024 and 2048; new flags must not
+	/// reuse the bits that are already taken.
+	/// </summary>
+	[Flags]
+	public enum DialogCreateFlags
+	{
+		None = 0,
+		ApplyButton = 1,
+		DefaultButton = 2,
+		HelpButton = 4,
+		PresetNewButton = 16,
+		PresetOpenButton = 32,
+		PresetSaveButton = 64,
+		SizableArrow = 256,
+		Preview3DButton = 512,
+		OptionsButton = 1024,
+		/// <summary>
+		/// 4096 leaves bit 2048 unused between OptionsButton and this flag.
+		/// </summary>
+		HtmlHelpButton = 4096
+	}
+
+	public enum DialogDataEventType
+	{
+		UpdateDialog,
+		UpdateDialogUI,
+		AppliedToObject,
+		AppliedToData,
+		DialogRequest
+	}
+
+	public enum DialogHelpType
+	{
+		HtmlPage,
+		Content,
+		Search,
+		Index
+	}
+
+	public enum DialogRequestType
+	{
+		InsertDialogPage,
+		RemoveDialogPage
+	}
+
+	public enum PageDialogType
+	{
+		ListDialog,
+		TreeDialog
+	}
+
+	/// <summary>
+	/// Sets which data objects get the event: from the first page only, the selected page, all
+	/// pages, or each data object only once.
+	/// </summary>
+	public enum PageEventHandlingType
+	{
+		FirstPageDataObject,
+		FirstPageDataParent,
+		SelectedPageDataObject,
+		SelectedPageDataParent,
+		AllPages,
+		EachDataObjectOnce
+	}
+
+	public enum TypeNameCase
+	{
+		Singular,
+		Plural,
+		Genitive
+	}
+
+	/// <summary>
+	/// Outcome of updating a dialog from data. The Invalid values mean the data was rejected, and
+	/// DialogIndeterminate means mixed values.
+	/// </summary>
+	public enum UpdateDialogDataResult
+	{
+		NoOperation,
+		DataTypeInvalid,
+		DataValidated,
+		DataInvalid,
+		DialogUpdated,
+		DialogIndeterminate
+	}
+}

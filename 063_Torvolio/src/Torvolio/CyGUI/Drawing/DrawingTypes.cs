@@ -1,0 +1,78 @@
+using System;
+
+namespace Torvolio.CyGUI.Drawing
+{
+	/// <summary>
+	/// The values are single bits, so they combine; for example 1 | 16 = 17 applies only the line
+	/// color and the fill color.
+	/// </summary>
+	[Flags]
+	public enum ApplyDrawingPropsFlags
+	{
+		None = 0,
+		ApplyLineColor = 1,
+		ApplyLineWidth = 2,
+		ApplyLinePenStyle = 4,
+		ApplyLineOther = 8,
+		ApplyFillColor = 16,
+		ApplyFillBackColor = 32,
+		ApplyFillStyle = 64,
+		ApplyFillOther = 128
+	}
+
+	public enum FillStyle
+	{
+		Empty,
+		Solid,
+		Texture,
+		Hatch,
+		LinearGradient,
+		Symbol,
+		PathGradient,
+		CustomHatch
+	}
+
+	public enum HAlignment
+	{
+		Left,
+		Center,
+		Right
+	}
+
+	public interface IDrawingPropsTarget
+	{
+		/// <summary>
+		/// Only the parts named in flags are to be applied; the rest of both property sets is
+		/// ignored.
+		/// </summary>
+		void ApplyDrawingProps(ApplyDrawingPropsFlags flags, LineProperties lineProps, FillProperties fillProps);
+	}
+
+	public enum LineStyle
+	{
+		Empty,
+		Solid,
+		Filled
+	}
+
+	public enum PenStyle
+	{
+		Solid,
+		Dash,
+		Dot,
+		DashDot,
+		DashDotDot
+	}
+
+	/// <summary>
+	/// The name says changed, but the args are preview args.
+	/// </summary>
+	public delegate void PropertiesChangedEventHandler(object sender, PropertiesPreviewEventArgs e);
+
+	public enum VAlignment
+	{
+		Top,
+		Center,
+		Bottom
+	}
+}

@@ -1,0 +1,100 @@
+using System.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
+
+namespace Torvolio.CyGUI.Sketches;
+
+/// <summary>
+/// Height dimension. In detailed mode it draws a horizontal tick with a red marker triangle and the
+/// length label, and otherwise it falls back to the base length drawing.
+/// </summary>
+public class SketchMeasureHeight : SketchMeasureLength
+{
+	private bool detailed;
+
+	public bool Detailed
+	{
+		get
+		{
+			return detailed;
+		}
+		set
+		{
+			detailed = value;
+		}
+	}
+
+	public SketchMeasureHeight(ISketchDynamic parentSketch, Line2 line2, MoveDirection direction)
+		: base(parentSketch)
+	{
+		line.CopyValuesFrom(line2);
+		base.direction = direction;
+	}
+
+	public override object Clone()
+	{
+		SketchMeasureHeight sketchMeasureHeight = new SketchMeasureHeight(parent, line, direction);
+		CopyValues(sketchMeasureHeight);
+		return sketchMeasureHeight;
+	}
+
+	public override void Draw(Graphics g, SketchTransformation trans)
+	{
+		if (!detailed)
+		{
+			base.Draw(g, trans);
+			return;
+		}
+		base.text = Util.Round(line.Length * parent.UnitFactor, parent.DecimalPlaces).ToString();
+		if (drawText)
+		{
+			base.text = base.text + " " + parent.UnitName;
+		}
+		Pen pen = new Pen(lineProps.LineColor);
+		lineProps.SetPenStyle(pen);
+		// The direction enum acts as a sign: a cast of -1 gives a marker offset of -10 pixels,
+		// which mirrors the marker to the left.
+		int num = 10 * (int)direction;
+		// The marker is placed at the end point with the greater model y.
+		Vector2 vector = ((line.p1.y > line.p2.y) ? line.p1 : line.p2);
+		Point point = trans.ViewManCtoDC(vector);
+		Point point2 = new Point(point.X + 2 * num, point.Y);
+		g.DrawLine(pen, point, point2);
+		Point[] array = new Point[3];
+		array[0] = new Point(point.X + num, point.Y);
+		array[1] = new Point(array[0].X - num / 2, point.Y - 10);
+		array[2] = new Point(array[0].X + num / 2, point.Y - 10);
+		g.FillPolygon(Brushes.Red, array);
+		g.DrawPolygon(pen, array);
+		g.DrawLine(pen, array[2], new Point(array[2].X + num, array[2].Y));
+		SizeF sizeF = g.MeasureString(base.text, font);
+		Point point3 = new Point(0, array[1].Y - Util.RoundToInt(sizeF.Height));
+		// For leftward markers the text is right-aligned to the triangle, so it ends at the left
+		// corner.
+		if (num < 0)
+		{
+			point3.X = array[1].X - Util.RoundToInt(sizeF.Width);
+		}
+		else
+		{
+			point3.X = array[1].X;
+		}
+		g.DrawString(base.text, font, Brushes.Blue, (PointF)point3);
+		selectPoly.Points.Clear();
+		selectPoly.Points.Add(new Vector2(point.X, point.Y));
+		selectPoly.Points.Add(new Vector2(point2.X, point2.Y));
+		selectPoly.Points.Add(new Vector2(point2.X, array[2].Y));
+		selectPoly.Points.Add(new Vector2(point.X, array[2].Y));
+		pen.Dispose();
+	}
+
+	protected override void CopyValues(SketchPrimitive clone)
+	{
+		base.CopyValues(clone);
+		if (clone is SketchMeasureHeight sketchMeasureHeight)
+		{
+			sketchMeasureHeight.detailed = detailed;
+		}
+	}
+}

@@ -1,0 +1,33 @@
+namespace Torvolio.PlugIns.SolidConstruction.Solids
+{
+    using System.Windows.Forms;
+    
+    using Torvolio.PrilaZo;
+    
+    using Controls = Torvolio.CyGUI.Controls;
+    
+    public partial class RotationPropertiesPage : CsgNodeDialogPage
+    {
+
+        #region Construction and Destruction
+
+        
+        
+        #endregion
+
+
+
+        #region Properties
+
+        
+        
+        #endregion
+        
+        
+        #region Methods
+
+        #endregion
+
+        
+    }
+}

@@ -1,0 +1,4 @@
+Partial Class Form_Beiblatt2
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,84 @@
+using System.ComponentModel;
+
+namespace Torvolio.PlugIns.QuantitySurvey.BaseInformation
+{
+	/// <summary>
+	/// 額縁窓
+	/// </summary>
+	public class BaseInformationWinCon
+	{
+		/// <summary>
+		/// 情報の初期化
+		/// </summary>
+		public BaseInformationWinCon()
+		{
+			// Blank strings rather than null for every field.
+			this.BaseType = string.Empty;
+			this.Identifier = string.Empty;
+			this.Width = string.Empty;
+			this.Height = string.Empty;
+			this.Depth = string.Empty;
+			this.OpeningArea = string.Empty;
+			this.Volume = string.Empty;
+		}
+
+		/// <summary>
+		/// 情報の初期化
+		/// </summary>
+		/// <param name="anyInfo"></param>
+		public BaseInformationWinCon(AnyBaseInformation anyInfo)
+		{
+			// Same seven-entry layout as doors and windows. A six-entry list throws
+			// ArgumentOutOfRangeException at index 6, which is Volume.
+			this.BaseType = anyInfo.FeatureList[0];
+			this.Identifier = anyInfo.FeatureList[1];
+			this.Width = anyInfo.FeatureList[2];
+			this.Height = anyInfo.FeatureList[3];
+			this.Depth = anyInfo.FeatureList[4];
+			this.OpeningArea = anyInfo.FeatureList[5];
+			this.Volume = anyInfo.FeatureList[6];
+		}
+
+		/// <summary>
+		/// 額縁窓部材の種別
+		/// </summary>
+		[Browsable(false)]
+		public string BaseType { get; set; }
+
+		/// <summary>
+		/// 識別子
+		/// </summary>
+		[Browsable(true)]
+		public string Identifier { get; set; }
+
+		/// <summary>
+		/// 額縁窓の幅
+		/// </summary>
+		[Browsable(true)]
+		public string Width { get; set; }
+
+		/// <summary>
+		/// 額縁窓の高さ
+		/// </summary>
+		[Browsable(true)]
+		public string Height { get; set; }
+
+		/// <summary>
+		/// 額縁窓枠の奥行き
+		/// </summary>
+		[Browsable(true)]
+		public string Depth { get; set; }
+
+		/// <summary>
+		/// 額縁窓の開口面積
+		/// </summary>
+		[Browsable(true)]
+		public string OpeningArea { get; set; }
+
+		/// <summary>
+		/// 体積
+		/// </summary>
+		[Browsable(true)]
+		public string Volume { get; set; }
+	}
+}
