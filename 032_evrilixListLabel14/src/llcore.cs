@@ -2892,7 +2892,7 @@ namespace evrilix.ListLabel14
             if (this.m_Parent != null && this.m_Parent.DataSource != null)
             {
                 // PERFORM auto-definition of variables here        
-                if (this.m_Parent.AdvancedDataBinding && (this.m_Parent.DataSource is DataSet || this.m_Parent.DataSource is DataViewManager) && projectType == LlProject.List && this.m_Parent.AutoMasterMode != AutoMasterMode.Off)
+                if (this.m_Parent.AdvancedDataBinding && (this.m_Parent.DataSource is DataSet || this.m_Parent.DataSource is DataViewManager) && projectType == LlProject.List && this.m_Parent.AutoMasterMode != LlAutoMasterMode.None)
                 {   
                     // Pass in data structure
                     this.m_Parent.PassDataStructure();                                                   

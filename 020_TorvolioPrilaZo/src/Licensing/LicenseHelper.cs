@@ -9,7 +9,7 @@ namespace Torvolio.PrilaZo.Licensing
 	public static class LicenseHelper
 	{
 		private static System.Collections.Generic.SortedDictionary<string, LicenseAttributes> _mLicensedApplications;
-		private static Torvolio.PrilaZo.Licensing.BaseException _mLastError;
+		private static Torvolio.PrilaZo.BaseException _mLastError;
 		private static string _mAppIdPostFix;
 		private const string PUBLIC_KEY = "<RSAKeyValue><Modulus>taRfKhjDpZeuIgUrVb23Bwi+ZSX7l/qToDAfn6y4UuacstGk25B7G+NxChg2WDbYwsyf6iHth1D7UK17ET9DgrhpJuyffMxt3NRaa3dUoBzerF7HVk3DDpDJkybzdJi5Chss5vCARquLrt9RUr+EavGUMtvX12LMiNA2ahF7pyc=</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>";
 		private const string TS_REG_KEY = "ts";
@@ -596,7 +596,7 @@ namespace Torvolio.PrilaZo.Licensing
 				ValidateLicenseAttributes(licAttribs);
 				return true;
 			}
-			catch (Torvolio.PrilaZo.Licensing.BaseException exception)
+			catch (Torvolio.PrilaZo.BaseException exception)
 			{
 				_mLastError = exception;
 				Logging.Log(null, exception);
@@ -634,7 +634,7 @@ namespace Torvolio.PrilaZo.Licensing
 			}
 			catch (System.Exception exc)
 			{
-				if (GlobalConfig.LoggingLevel == LogLevel.Debugging)
+				if (GlobalConfig.LoggingLevel == LoggingLevelType.Debug)
 				{
 					Logging.Log(null, exc);
 				}

@@ -18,7 +18,7 @@ namespace evrilix.ListLabel14.Dom
 				//the positions/row numbering are not deterministic
 				//Please note: the engine fails already while calculation the crosstab ...
 				if (this.Parent.DataSource is DataSet || this.Parent.DataSource is DataViewManager)
-					if (this.Parent.AutoMasterMode != LlAdvancedDataMode.Virtual)
+					if (this.Parent.AutoMasterMode != LlAutoMasterMode.None)
 						LLException.CheckReturn((int)LlError.ADVDATA_MODE_REAL_FORBIDDEN);
 			}
 		}

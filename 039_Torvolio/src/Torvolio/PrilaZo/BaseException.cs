@@ -34,7 +34,7 @@ namespace Torvolio.PrilaZo
       Initialize(callingAssembly);
 
       // Only this level checks LoggingLevel; the subclasses log whenever their log flag is true.
-      if (log && GlobalConfig.LoggingLevel != LoggingLevelValues.DoNotLog) {
+      if (log && GlobalConfig.LoggingLevel != LoggingLevelType.DoNotLog) {
         Logging.Log (null, this.Message, LoggingType.ExceptionThrown);
       }
     }

@@ -68,7 +68,7 @@ namespace Torvolio.PrilaZo
             {
                 // Empty line
                 errorString.Append(Environment.NewLine);
-                errorString.Append(Messages.Exception9100);
+                errorString.Append(ResourceHelper.GetString("Exception9100"));
             }
             else
             {

@@ -9,7 +9,7 @@ namespace Torvolio.PrilaZo {
 	/// <summary>
 	/// Implements local resources.
 	/// </summary>
-	public class ResourceHelper : Singleton<ResourceHelper>, IResourceReader {
+	public class ResourceHelper : Singleton<ResourceHelper>, Globalization.IResourceReader {
 		#region Private Members
 		/// <summary>
 		/// The internal resource manager.

@@ -6,7 +6,7 @@ using System.Drawing.Drawing2D;
 using System.Xml;
 using System.Xml.XPath;
 
-namespace Brivelin.PrilaZo.Configuration {
+namespace Torvolio.PrilaZo.Configuration {
 	/// <summary>
 	/// A single named setting whose value is kept together with a type code; the type code drives
 	/// how the value is written to and read from the text of an "option" XML element.
@@ -710,7 +710,7 @@ namespace Brivelin.PrilaZo.Configuration {
 				if (result == null) {
 					result = base.FullPath;
 				} else {
-					result += CyConfigOption.PathDelimiter + base.FullPath;
+					result += CyConfig.DefaultPathSeparator + base.FullPath;
 				}
 				return result;
 			}

@@ -2,11 +2,11 @@ using System;
 using System.Reflection;
 using System.Windows.Forms;
 using System.IO;
-using Brivelin.PrilaZo.IO;
+using Torvolio.PrilaZo.IO;
 
 using System.Collections.Generic;
 
-namespace Brivelin.PrilaZo.Win32
+namespace Torvolio.PrilaZo.Win32
 {
     /// <summary>
     /// Summary description for SevLock.

@@ -1,5 +1,5 @@
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
 using System;
 using System.Diagnostics;
 using System.Drawing;
@@ -9,7 +9,7 @@ using System.Security.Principal;
 using System.Text;
 using System.Windows.Forms;
 
-namespace Brivelin.PrilaZo.Win32
+namespace Torvolio.PrilaZo.Win32
 {
 	/// <summary>
 	/// Summary description for SevLockHelper.

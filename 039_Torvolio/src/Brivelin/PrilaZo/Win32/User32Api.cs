@@ -2,7 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 using System.Drawing;
 
-namespace Brivelin.PrilaZo.Win32
+namespace Torvolio.PrilaZo.Win32
 {
 	/// <summary>
 	/// Summary description for User32Api.

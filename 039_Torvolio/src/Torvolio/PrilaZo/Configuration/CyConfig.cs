@@ -5,7 +5,6 @@ using System.IO;
 using System.Text;
 using System.Xml;
 using System.Xml.XPath;
-using Torvolio.PrilaZo.Components;
 using Torvolio.PrilaZo.IO;
 using System.Xml.Schema;
 

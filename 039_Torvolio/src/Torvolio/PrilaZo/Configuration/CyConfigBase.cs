@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Xml.XPath;
 
-using Torvolio.PrilaZo.Components;
 
 namespace Torvolio.PrilaZo.Configuration
 {

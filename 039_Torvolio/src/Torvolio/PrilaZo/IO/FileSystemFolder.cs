@@ -3,8 +3,8 @@ using System;
 using System.IO;
 using System.Collections;
 using System.Windows.Forms;
-using Torvolio.PrilaZo.Win32.Kernel32Api;
-using Torvolio.PrilaZo.Win32.Shell32Api;
+using static Torvolio.PrilaZo.Win32.Kernel32Api;
+using static Torvolio.PrilaZo.Win32.Shell32Api;
 
 namespace Torvolio.PrilaZo.IO
 {

@@ -7,6 +7,8 @@ namespace Torvolio.PrilaZo.IO {
     /// </summary>
     [Flags]
     public enum FileTypeCategoryFlags {
+        None = 0,
         AllowUseObjectSize = 1,
+        ShowOnTheFly = 2,
     }
 }

@@ -671,7 +671,7 @@ namespace Torvolio.PrilaZo.IO
         /// </summary>
         /// <returns>An <see cref="IWriterEnumerator">IWriterEnumerator</see> for the entire <see cref="WriterList">WriterList</see>.</returns>
         public IWriterEnumerator GetEnumerator() { return new Enumerator(_data); }
-        IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
+        IEnumerator IEnumerable.GetEnumerator() { return new Enumerator(_data); }
 
         /// <summary>
         /// Searches for the specified <see cref="IWriter">writer</see> and returns the zero-based index of the

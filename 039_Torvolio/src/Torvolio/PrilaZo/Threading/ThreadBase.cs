@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.Threading;
 using System.Windows.Forms;
-using Torvolio.PrilaZo.Components;
 using Torvolio.PrilaZo.Configuration;
 
 namespace Torvolio.PrilaZo.Threading

@@ -1,0 +1,56 @@
+namespace evrilix.ListLabel14
+{
+	/// <summary>
+	/// Numeric job options (LlSetOption / LlGetOption).
+	/// </summary>
+	public enum LlOption
+	{
+		NoAutoPropertyCorrection,
+		CallbackMask,
+		LLXInterface,
+		UIStyle,
+		DesignerPreviewParameter,
+		DesignerExportParameter,
+		DesignerPrintSingleThreaded,
+		DelayTableHeader,
+		MaxRtfVersion,
+		AddVarsToFields,
+		AutoMultiPage,
+		CompressStorage,
+		ConvertCRLF,
+		SetCreationInfo,
+		EmfResolution,
+		ExpressionSeparatorRepresentationCode,
+		HelpAvailable,
+		IncludeFontDescent,
+		InterCharSpacing,
+		LockNextCharRepresentationCode,
+		Units,
+		MultipleTableLines,
+		NewExpressions,
+		NoNoTableCheck,
+		NoParameterCheck,
+		OpenFileDialog_Explorer,
+		PhantomspaceRepresentationCode,
+		Preview_RectLeft,
+		Preview_RectTop,
+		Preview_RectWidth,
+		Preview_RectHeight,
+		Preview_Zoom_Percent,
+		SortVariables,
+		SpaceOptimization,
+		StorageSystem,
+		SupportPagebreak,
+		TableColoring,
+		TabRepresentationCode,
+		TabStops,
+		TextquoteRepresentationCode,
+		UseBarcodeSizes,
+		UseChartFields,
+		UseHostprinter,
+		VarsCaseSensitive,
+		XlatVarnames,
+		NoPrintJobSupervision,
+		IncrementalPreview
+	}
+}

@@ -1,0 +1,10 @@
+namespace evrilix.ListLabel14
+{
+	/// <summary>
+	/// Storage format of preview files.
+	/// </summary>
+	public enum LlStorageSystem
+	{
+		SingleFile
+	}
+}

@@ -1,0 +1,25 @@
+namespace Torvolio.PrilaZo
+{
+    /// <summary>
+    /// The kind of a log entry written through <see cref="Logging"/>.
+    /// </summary>
+    public enum LoggingType
+    {
+        /// <summary>No kind given.</summary>
+        Unspecified = 0,
+        /// <summary>A plain note; never gets a stack trace.</summary>
+        Information,
+        /// <summary>A state that may lead to a fault.</summary>
+        Warning,
+        /// <summary>A fault the program goes on from.</summary>
+        Error,
+        /// <summary>A fault the program cannot go on from.</summary>
+        Fatal,
+        /// <summary>Output for developers.</summary>
+        Debug,
+        /// <summary>An exception caught and handled.</summary>
+        ExceptionCaught,
+        /// <summary>An exception created to be thrown.</summary>
+        ExceptionThrown
+    }
+}
