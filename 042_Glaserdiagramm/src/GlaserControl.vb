@@ -201,6 +201,9 @@ Partial Public Class GlaserControl
     Friend WithEvents ListView As System.Windows.Forms.ListView
 
 #Region "Variablen"
+    ' Null is the zero the drawing code compares thicknesses with and starts its coordinates from.
+    Private Const Null As Single = 0
+
     Private Bauteil As VarBauteil
 
     Private Bauteilauswertung As VarAuswertung
