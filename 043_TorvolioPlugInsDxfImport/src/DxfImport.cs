@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.DxfImport
             }
             // The Teigha host must exist before any AcadDrawingLoader is used, so it is created
             // before the loader is registered.
-            odaHostApp = new OdaHostAppClass();
+            odaHostApp = (OdaHostApp)ProgIdActivator.CreateInstance("TeighaX.OdaHostApp");
             acadApplication = ((IOdaHostApp3)odaHostApp).Application;
             IOManager.IORegistry[CyFileType.Graphics2D].Loaders.Add(new AcadDrawingLoader());
             // Registers BAcadDrawing as a base object type under the 2D graphics category so

@@ -1,7 +1,7 @@
 using System;
 using System.IO;
 using System.Windows.Forms;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 using NvAPIWrapper;
 using NvAPIWrapper.DRS;
 using NvAPIWrapper.Native;

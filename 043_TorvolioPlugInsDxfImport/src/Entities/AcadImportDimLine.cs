@@ -519,7 +519,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
         dim = dim1;
       else
         dim = dim2;
-      ( (IOdaBagFiler) new OdaBagFilerClass() ).ObjectToBuffer( (IAcadObject) dim, ref filerBuffer, ref filerDataBuffer );
+      ( (IOdaBagFiler) ProgIdActivator.CreateInstance( "TeighaX.OdaBagFiler" ) ).ObjectToBuffer( (IAcadObject) dim, ref filerBuffer, ref filerDataBuffer );
       short[] typeBuffer = (short[]) filerBuffer;
       Object[] dataBuffer = (Object[]) filerDataBuffer;
       Vector3 v = null;

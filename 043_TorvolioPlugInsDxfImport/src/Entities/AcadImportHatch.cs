@@ -225,7 +225,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             // when there is exactly one loop.
             if (acadHatch.NumberOfLoops == 1)
             {
-                new OdaBagFilerClass().ObjectToBuffer(acadHatch, ref codesBuffer, ref valuesBuffer);
+                ((OdaBagFiler)ProgIdActivator.CreateInstance("TeighaX.OdaBagFiler")).ObjectToBuffer(acadHatch, ref codesBuffer, ref valuesBuffer);
                 short[] codes = (short[])codesBuffer;
                 object[] values = (object[])valuesBuffer;
                 for (int i = 0; i < codes.Length; i++)

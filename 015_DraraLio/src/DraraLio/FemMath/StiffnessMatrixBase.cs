@@ -1,5 +1,4 @@
 using System;
-using DraraLio.StatusLog;
 using System.ComponentModel;
 using System.Windows.Forms;
 
@@ -28,6 +27,22 @@ namespace DraraLio.FemMath
             /// solv_CGIte_with_precondition
             /// </summary>
             solv_CGIte_with_precondition = 2,
+            /// <summary>
+            /// no solver chosen yet
+            /// </summary>
+            Invalid = -1,
+            /// <summary>
+            /// direct solve, skyline storage
+            /// </summary>
+            SkylineMatrix = 3,
+            /// <summary>
+            /// direct solve, Cholesky of the row storage
+            /// </summary>
+            SLICHOLESKY = 4,
+            /// <summary>
+            /// direct solve
+            /// </summary>
+            DIRECT = 5,
         }
         #region fields
         protected int rows;
@@ -166,6 +181,13 @@ namespace DraraLio.FemMath
         /// -1 marks a matrix type that has no solver.
         /// </summary>
         internal virtual int CGIteVektor(FemVector ud, FemVector PQ, double dEpsTemp, int iIterations)
+        {
+            return -1;
+        }
+        /// <summary>
+        /// -1 marks a matrix type that has no conjugate gradient solver.
+        /// </summary>
+        internal virtual int CGP_solver(FemVector U, FemVector externsl_force, double eps, int iter)
         {
             return -1;
         }

@@ -288,7 +288,7 @@ namespace DraraLio.FemMath
             int total_dofs = Rows;          // pocet radku matice
 
             // test on inner dimension
-            Details(str_inner_dimension, total_dofs);
+            ReportStatus(str_inner_dimension, total_dofs);
             // local variables and arrays
             FemVector v = new FemVector(total_dofs);            // residuum vector
             FemVector g = new FemVector(total_dofs);            // directive vector
@@ -315,7 +315,7 @@ namespace DraraLio.FemMath
             double screen_min = double.MaxValue;
 
             // required error
-            Details(str_required_err, eps);
+            ReportStatus(str_required_err, eps);
 
             // main loop 
             while (count_it < iter)
@@ -339,8 +339,8 @@ namespace DraraLio.FemMath
                 // then resets the window.
                 if (count_it % 50 == 0)
                 {
-                    Details(str_it_number, count_it);
-                    Details(str_achieved_err, (screen_min / eps2));
+                    ReportStatus(str_it_number, count_it);
+                    ReportStatus(str_achieved_err, (screen_min / eps2));
                     screen_min = double.MaxValue;
                 }
 
@@ -357,13 +357,13 @@ namespace DraraLio.FemMath
                 // drops below 2e-4.
                 if (eps1 < (eps * eps2))
                 {
-                    Details(str_achieved_err, (eps1 / eps2));
+                    ReportStatus(str_achieved_err, (eps1 / eps2));
                     break;      // achive needed error
                 }
             }     // while (count_it < iter)
 
             // achieved iterations
-            Details(str_achieved_it, count_it);
+            ReportStatus(str_achieved_it, count_it);
 
             // Equals iter when the tolerance was never reached.
             return count_it;

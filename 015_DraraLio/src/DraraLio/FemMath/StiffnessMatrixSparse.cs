@@ -320,7 +320,7 @@ namespace DraraLio.FemMath
             string pom_comments = XK._str_author + XK._17 + str_comments;
 
             // vygenerovani CGP
-            Details(str_info, XK._str_cgp_generate_matrix_A);
+            ReportStatus(str_info, XK._str_cgp_generate_matrix_A);
             // Converts r_nop into the compressed arrays and drops r_nop. Everything after this
             // uses index, rows and data.
             FillSparsePointer();
@@ -338,27 +338,27 @@ namespace DraraLio.FemMath
 
             // kontrolni vypis sirky pasma
             string str_int = String.Format(XK._18, XK._str_max_placed, bandwidth, disbandwitdh);
-            Details(str_info, str_int);
-            Details(str_info, "");
+            ReportStatus(str_info, str_int);
+            ReportStatus(str_info, "");
 
             // max. velikost pasma je rozdilna - neni symetricke
             if (bandwidth != disbandwitdh)
             {
-                Details(str_info, XK._str_no_symetic);
-                Details(str_info, "");
+                ReportStatus(str_info, XK._str_no_symetic);
+                ReportStatus(str_info, "");
                 return -1;
             }     // if (bandwidth != bandwitdh )
 
             // zjisteni celkoveho stupnu volnosti
-            Details(str_inner_dimension, matrix_width);
-            Details(str_info, "");
+            ReportStatus(str_inner_dimension, matrix_width);
+            ReportStatus(str_info, "");
 
             // vypis metody
-            Details(str_info, XK._str_cgp_method);
-            Details(str_info, pom_comments);
-            Details(str_info, XK._19);
-            Details(str_info, XK._20);
-            Details(str_info, "");
+            ReportStatus(str_info, XK._str_cgp_method);
+            ReportStatus(str_info, pom_comments);
+            ReportStatus(str_info, XK._19);
+            ReportStatus(str_info, XK._20);
+            ReportStatus(str_info, "");
 
             // Wraps the array returned by GetFld; CgpVector keeps the array it is given.
             CgpVector U_vector = new CgpVector(U.GetFld());        // new class for vector
@@ -366,14 +366,14 @@ namespace DraraLio.FemMath
             CgpSolver cgp_denom = new CgpSolver(this);
 
             // vypocet
-            Details(str_required_err, eps);
+            ReportStatus(str_required_err, eps);
             int count_it = 0;                // number of iterations
             double res_error = 0.0;          // error in residuum
             // The iteration cap passed here is matrix_width, and the final error arrives in
             // res_error.
             cgp_denom.CGP_denom(externsl_force_vector, U_vector, eps, matrix_width, ref count_it, out res_error);
 
-            Details(str_achieved_it, count_it);
+            ReportStatus(str_achieved_it, count_it);
 
             // Counts iterations done; this is the cap when the tolerance was not reached.
             return count_it;                // return number of iterations
@@ -784,7 +784,7 @@ namespace DraraLio.FemMath
                     // biconjugate-gradient start.
                     shadow_residuum[i] = residuum[i];
                 }     // for (i = 0; i < count; i++)
-                this.thisMatrix.Details(this.thisMatrix.str_achieved_err, 1.0);
+                this.thisMatrix.ReportStatus(this.thisMatrix.str_achieved_err, 1.0);
                 // Errors are measured relative to the preconditioned force norm. For example, a
                 // norm of 50 with a preconditioned residual norm of 0.5 gives an error of 0.01.
                 this.Precondition(externsl_force, precond_residuum);
@@ -803,7 +803,7 @@ namespace DraraLio.FemMath
                     if (count_it % 10 == 0)
                     {
                         this.thisMatrix.StopIfCancelByUser();
-                        this.thisMatrix.Details(this.thisMatrix.str_it_number, count_it);
+                        this.thisMatrix.ReportStatus(this.thisMatrix.str_it_number, count_it);
                     }
 
 
@@ -827,14 +827,14 @@ namespace DraraLio.FemMath
                     // the window.
                     if (count_it % 20 == 0)
                     {
-                        this.thisMatrix.Details(this.thisMatrix.str_achieved_err, min_error);
+                        this.thisMatrix.ReportStatus(this.thisMatrix.str_achieved_err, min_error);
                         min_error = double.MaxValue;
                     }
                     // Stops as soon as the relative preconditioned residual reaches eps. Otherwise
                     // the loop ends at max_iter and error keeps the last value.
                     if (error <= eps)
                     {
-                        this.thisMatrix.Details(this.thisMatrix.str_achieved_err, error);
+                        this.thisMatrix.ReportStatus(this.thisMatrix.str_achieved_err, error);
                         return;
                     }
                 }     // while (count_it < max_iter)

@@ -1,0 +1,9 @@
+namespace DraraLio.FVM
+{
+    /// <summary>
+    /// Material of finite volume cells.
+    /// </summary>
+    public interface IFvmMaterial
+    {
+    }
+}

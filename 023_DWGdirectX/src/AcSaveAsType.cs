@@ -1,0 +1,9 @@
+namespace DWGdirectX
+{
+    /// <summary>
+    /// File format of SaveAs.
+    /// </summary>
+    public enum AcSaveAsType
+    {
+    }
+}

@@ -1,0 +1,16 @@
+// Stand-in for the NvAPIWrapper library (a managed binding of the NVIDIA driver API, nvapi64.dll):
+// the handle of a driver settings session.
+using System;
+
+namespace NvAPIWrapper.Native.DRS.Structures
+{
+    public struct DRSSessionHandle
+    {
+        internal IntPtr MemoryAddress;
+
+        public bool IsNull
+        {
+            get { return MemoryAddress == IntPtr.Zero; }
+        }
+    }
+}
