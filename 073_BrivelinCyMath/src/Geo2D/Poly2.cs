@@ -3,11 +3,11 @@ using System.Collections.Generic;
 using System.Text;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo3D;
 
-namespace Brivelin.CyMath.Geo2D
+namespace Torvolio.CyMath.Geo2D
 {
   /// <summary>
   /// Polygon class.

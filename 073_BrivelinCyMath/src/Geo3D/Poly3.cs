@@ -2,18 +2,18 @@ using System;
 using System.Runtime.Serialization;
 using System.Text;
 using System.Windows.Forms;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.PrilaZo;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
 
-namespace Brivelin.CyMath.Geo3D
+namespace Torvolio.CyMath.Geo3D
 {
 	/// <summary>
 	/// 3D polygon class.
 	/// If the polygon is closed, then the last point is not the same as the first point.
 	/// </summary>
 	[Serializable]
-	public class Poly3
+	public partial class Poly3
 		: IGeo3D, ITransformable, ICloneable, ISerializable
 	{
 		[Flags]
@@ -88,7 +88,7 @@ namespace Brivelin.CyMath.Geo3D
 		/// <summary>
 		/// Constructs a Poly3 object from a 2D polygon. The z value of all points defaults to 0.
 		/// </summary>
-		public Poly3(Brivelin.CyMath.Geo2D.Poly2 poly)
+		public Poly3(Torvolio.CyMath.Geo2D.Poly2 poly)
 			: this(poly, 0.0)
 		{
 		}
@@ -96,7 +96,7 @@ namespace Brivelin.CyMath.Geo3D
 		/// <summary>
 		/// Constructs a Poly3 object from a 2D polygon. The z value of all points is specified.
 		/// </summary>
-		public Poly3(Brivelin.CyMath.Geo2D.Poly2 poly, double defaultZ)
+		public Poly3(Torvolio.CyMath.Geo2D.Poly2 poly, double defaultZ)
 		{
 			if (poly == null)
 			{
@@ -649,7 +649,7 @@ namespace Brivelin.CyMath.Geo3D
 				}
 
 				// in the planePN's xy-plane, creates a temporary poly.
-				Brivelin.CyMath.Geo2D.Poly2 poly2 = Poly3Ex.ConvertInPlane(matrixPNxy, poly3ToSplit);
+				Torvolio.CyMath.Geo2D.Poly2 poly2 = Poly3Ex.ConvertInPlane(matrixPNxy, poly3ToSplit);
 				
 				System.Collections.Generic.List<Poly3> pieces = new System.Collections.Generic.List<Poly3>();
 				// Any exception, including one from GetPolygonPlane with fewer than 3 points,
@@ -660,7 +660,7 @@ namespace Brivelin.CyMath.Geo3D
 				// puts them onto the source plane. The pieces are left open.
 				Matrix34 matrixP3 = Matrix34.Invert(matrixPNxy);
 
-				foreach (Brivelin.CyMath.Geo2D.Poly2 s in splits)
+				foreach (Torvolio.CyMath.Geo2D.Poly2 s in splits)
 				{
 					Poly3 piece = new Poly3();
 					foreach (Vector2 v in s.Points)
@@ -701,10 +701,10 @@ namespace Brivelin.CyMath.Geo3D
 				}
 
 				// in the planePN's xy-plane, creates a temporary poly.
-				Brivelin.CyMath.Geo2D.Poly2 poly2 = Poly3Ex.ConvertInPlane(matrixPNxy, basePoly);
+				Torvolio.CyMath.Geo2D.Poly2 poly2 = Poly3Ex.ConvertInPlane(matrixPNxy, basePoly);
 				// The operand is projected with the base polygon's frame, so it is only meaningful
 				// when it lies in the same plane.
-				Brivelin.CyMath.Geo2D.Poly2 op2 = Poly3Ex.ConvertInPlane(matrixPNxy, ope);
+				Torvolio.CyMath.Geo2D.Poly2 op2 = Poly3Ex.ConvertInPlane(matrixPNxy, ope);
 
 				Poly2List diffs = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, poly2, op2);
 				// Null means the clipper returned nothing. An empty list instead means an
@@ -716,7 +716,7 @@ namespace Brivelin.CyMath.Geo3D
 
 				System.Collections.Generic.List<Poly3> diffL = new System.Collections.Generic.List<Poly3>();
 				Matrix34 matrixP3 = Matrix34.Invert(matrixPNxy);
-				foreach (Brivelin.CyMath.Geo2D.Poly2 diff in diffs)
+				foreach (Torvolio.CyMath.Geo2D.Poly2 diff in diffs)
 				{
 					Poly3 newPoly = new Poly3();
 					foreach (Vector2 v in diff.Points)
@@ -822,10 +822,10 @@ namespace Brivelin.CyMath.Geo3D
 		/// The concept is to project any 3D polygon onto the xy-plane (by dropping the z component) no matter what.
 		/// </summary>
 		/// <param name="axis"></param>
-		public Brivelin.CyMath.Geo2D.Poly2 Flatten(Util.AxisType axis)
+		public Torvolio.CyMath.Geo2D.Poly2 Flatten(Util.AxisType axis)
 		{
 			this.ValidateControlPoints();
-			Brivelin.CyMath.Geo2D.Poly2 poly2 = new Brivelin.CyMath.Geo2D.Poly2();
+			Torvolio.CyMath.Geo2D.Poly2 poly2 = new Torvolio.CyMath.Geo2D.Poly2();
 			poly2.Closed = this.Closed;
 			switch (axis)
 			{
@@ -861,17 +861,17 @@ namespace Brivelin.CyMath.Geo3D
 		/// avoids data loss if the polygon is planar and the plane coordinate is
 		/// correctly guessed.
 		/// </summary>
-		public Brivelin.CyMath.Geo2D.Poly2 Flatten(Util.PlaneType planeType)
+		public Torvolio.CyMath.Geo2D.Poly2 Flatten(Util.PlaneType planeType)
 		{
 			try
 			{
 				this.ValidateControlPoints();
-				Brivelin.CyMath.Geo2D.Poly2 flatPoly = null;
+				Torvolio.CyMath.Geo2D.Poly2 flatPoly = null;
 				// For PlaneSelf, flatPoly is created later by FlattenToPlane, so the axis-plane
 				// cases must allocate it here.
 				if (planeType != Util.PlaneType.PlaneSelf)
 				{
-					flatPoly = new Brivelin.CyMath.Geo2D.Poly2();
+					flatPoly = new Torvolio.CyMath.Geo2D.Poly2();
 					flatPoly.Closed = this.Closed;
 				}
 				switch (planeType)
@@ -904,7 +904,7 @@ namespace Brivelin.CyMath.Geo3D
 			}
 			catch
 			{
-				return new Brivelin.CyMath.Geo2D.Poly2();
+				return new Torvolio.CyMath.Geo2D.Poly2();
 			}
 		}
 
@@ -912,7 +912,7 @@ namespace Brivelin.CyMath.Geo3D
 		/// Creates a 2D version of this 3D polygon by using a user-specified plane.
 		/// The polygon points are transformed from its own self-plane to the given plane.
 		/// </summary>
-		public Brivelin.CyMath.Geo2D.Poly2 Flatten(Plane plane)
+		public Torvolio.CyMath.Geo2D.Poly2 Flatten(Plane plane)
 		{
 			try
 			{
@@ -921,7 +921,7 @@ namespace Brivelin.CyMath.Geo3D
 			}
 			catch
 			{
-				return new Brivelin.CyMath.Geo2D.Poly2();
+				return new Torvolio.CyMath.Geo2D.Poly2();
 			}
 		}
 
@@ -1044,7 +1044,7 @@ namespace Brivelin.CyMath.Geo3D
 		public bool IsPointInside (Vector3 point)
 		{
 			Plane polygonPlane = this.GetPolygonPlane();
-			Brivelin.CyMath.Geo2D.Poly2 localPoly = null;
+			Torvolio.CyMath.Geo2D.Poly2 localPoly = null;
 			Vector2 localPoint = null;
 			// Near-vertical planes would collapse when their z is dropped, so the polygon and the
 			// point are moved into the plane's own frame. Otherwise the test runs on the plain xy
@@ -1060,7 +1060,7 @@ namespace Brivelin.CyMath.Geo3D
 			else
 			{
 				localPoint = new Vector2(point);
-				localPoly = new Brivelin.CyMath.Geo2D.Poly2(this);
+				localPoly = new Torvolio.CyMath.Geo2D.Poly2(this);
 			}
 			return localPoly.IsPointInside(localPoint);
 		}
@@ -1078,7 +1078,7 @@ namespace Brivelin.CyMath.Geo3D
 		public bool IsPointInside (Vector3 point, bool polyPointsAreInside, bool pointsOnLineSegmentsAreInside)
 		{
 			Plane polygonPlane = this.GetPolygonPlane();
-			Brivelin.CyMath.Geo2D.Poly2 localPoly = null;
+			Torvolio.CyMath.Geo2D.Poly2 localPoly = null;
 			Vector2 localPoint = null;
 			if (Util.NearZero(polygonPlane.Normal.z))
 			{
@@ -1091,7 +1091,7 @@ namespace Brivelin.CyMath.Geo3D
 			else
 			{
 				localPoint = new Vector2(point);
-				localPoly = new Brivelin.CyMath.Geo2D.Poly2(this);
+				localPoly = new Torvolio.CyMath.Geo2D.Poly2(this);
 			}
 			return localPoly.IsPointInside(localPoint, polyPointsAreInside, pointsOnLineSegmentsAreInside);
 		}
@@ -1745,9 +1745,9 @@ namespace Brivelin.CyMath.Geo3D
 			}
 		}
 
-		Brivelin.CyMath.Geo2D.Poly2 FlattenToPlane(Plane polygonPlane)
+		Torvolio.CyMath.Geo2D.Poly2 FlattenToPlane(Plane polygonPlane)
 		{
-			Brivelin.CyMath.Geo2D.Poly2 newPoly = new Brivelin.CyMath.Geo2D.Poly2();
+			Torvolio.CyMath.Geo2D.Poly2 newPoly = new Torvolio.CyMath.Geo2D.Poly2();
 			newPoly.Closed = this.Closed;
 			Matrix4 polygonPlaneMatrix = polygonPlane.CreateInverseMatrix();
 			// The transform is applied to a clone because Transform changes the points in place.
@@ -1760,7 +1760,7 @@ namespace Brivelin.CyMath.Geo3D
 			return newPoly;
 		}
 
-		static Line3 GetRightAngleEdge(Brivelin.CyMath.Collections.Line3List edges)
+		static Line3 GetRightAngleEdge(Torvolio.CyMath.Collections.Line3List edges)
 		{
 			if (edges == null || edges.Count == 0)
 			{

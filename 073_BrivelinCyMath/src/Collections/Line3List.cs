@@ -1,0 +1,165 @@
+using System;
+using System.Collections.Generic;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+
+namespace Torvolio.CyMath.Collections
+{
+  /// <summary>
+  /// List of 3D lines. Add returns the index of the new item.
+  /// </summary>
+  [Serializable]
+  public class Line3List : List<Line3>, ICloneable
+  {
+    #region CONSTRUCTORS
+
+    public Line3List()
+    {
+    }
+
+    public Line3List(int capacity)
+      : base(capacity)
+    {
+    }
+
+    /// <summary>
+    /// List holding the same item objects.
+    /// </summary>
+    public Line3List(IEnumerable<Line3> items)
+      : base(items)
+    {
+    }
+
+    #endregion // CONSTRUCTORS
+
+    #region METHODS
+
+    /// <summary>
+    /// Appends the item and returns its index.
+    /// </summary>
+    public new int Add(Line3 item)
+    {
+      base.Add(item);
+      return this.Count - 1;
+    }
+
+    /// <summary>
+    /// Deep copy: a new list of cloned items.
+    /// </summary>
+    public Line3List Copy()
+    {
+      Line3List list = new Line3List(this.Count);
+      foreach (Line3 item in this)
+        list.Add(item == null ? null : (Line3)item.Clone());
+      return list;
+    }
+
+    public virtual object Clone()
+    {
+      return this.Copy();
+    }
+
+    /// <summary>
+    /// The longest line (null for an empty list).
+    /// </summary>
+    public Line3 GetLongestLine()
+    {
+      Line3 longest = null;
+      foreach (Line3 l in this)
+        if (longest == null || l.Length > longest.Length)
+          longest = l;
+      return longest;
+    }
+
+    /// <summary>
+    /// Joins lines running along y (vertical) or along x that lie on one line and overlap or
+    /// touch into single lines (see MergeLines(Line3List, bool, bool)).
+    /// </summary>
+    public static Line3List MergeLines(Line3List lines, bool vertical)
+    {
+      return MergeLines(lines, vertical, true);
+    }
+
+    /// <summary>
+    /// Joins lines running along y (vertical) or along x that lie on one line and overlap into
+    /// single lines running in the positive direction; with mergeTouching, lines whose ends only
+    /// meet are joined as well. Lines in other directions are passed on as copies.
+    /// </summary>
+    public static Line3List MergeLines(Line3List lines, bool vertical, bool mergeTouching)
+    {
+      Line3List result = new Line3List();
+      Line3List along = new Line3List();
+      foreach (Line3 l in lines)
+      {
+        Vector3 d = l.GetDirection(true);
+        bool parallel = vertical
+          ? Util.NearZero(d.x, Poly2.EpsilonDist) && Util.NearZero(d.z, Poly2.EpsilonDist)
+          : Util.NearZero(d.y, Poly2.EpsilonDist) && Util.NearZero(d.z, Poly2.EpsilonDist);
+        Line3 c = new Line3(l);
+        if (!parallel || l.Length < Poly2.EpsilonDist)
+        {
+          result.Add(c);
+          continue;
+        }
+        if ((vertical ? c.p2.y - c.p1.y : c.p2.x - c.p1.x) < 0.0)
+          c.SwapPoints();
+        along.Add(c);
+      }
+
+      // Sorted by the fixed coordinates, then by the start along the direction.
+      along.Sort(delegate(Line3 a, Line3 b)
+      {
+        int c = (vertical ? a.p1.x : a.p1.y).CompareTo(vertical ? b.p1.x : b.p1.y);
+        if (c == 0)
+          c = a.p1.z.CompareTo(b.p1.z);
+        return c != 0 ? c : (vertical ? a.p1.y : a.p1.x).CompareTo(vertical ? b.p1.y : b.p1.x);
+      });
+
+      Line3 current = null;
+      foreach (Line3 l in along)
+      {
+        if (current != null
+            && Util.NearEqual(vertical ? current.p1.x : current.p1.y, vertical ? l.p1.x : l.p1.y, Poly2.EpsilonDist)
+            && Util.NearEqual(current.p1.z, l.p1.z, Poly2.EpsilonDist))
+        {
+          double end = vertical ? current.p2.y : current.p2.x;
+          double start = vertical ? l.p1.y : l.p1.x;
+          if (start < end - Poly2.EpsilonDist || (mergeTouching && start <= end + Poly2.EpsilonDist))
+          {
+            if ((vertical ? l.p2.y : l.p2.x) > end)
+              current.p2.CopyValuesFrom(l.p2);
+            continue;
+          }
+        }
+        current = l;
+        result.Add(current);
+      }
+      return result;
+    }
+
+    /// <summary>
+    /// Bounding box of all lines.
+    /// </summary>
+    public BBox3 GetBBox()
+    {
+      BBox3 box = new BBox3();
+      foreach (Line3 l in this)
+        box.AddBounds(l.GetBBox());
+      return box;
+    }
+
+    public void Transform(Matrix4 matrix)
+    {
+      foreach (Line3 l in this)
+        l.Transform(matrix);
+    }
+
+    public void Translate(Vector3 translation)
+    {
+      foreach (Line3 l in this)
+        l.Translate(translation);
+    }
+
+    #endregion // METHODS
+  }
+}

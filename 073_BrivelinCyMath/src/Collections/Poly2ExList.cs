@@ -1,0 +1,69 @@
+using System;
+using System.Collections.Generic;
+using Torvolio.CyMath.Geo2D;
+
+namespace Torvolio.CyMath.Collections
+{
+  /// <summary>
+  /// List of 2D polygons with holes. Add returns the index of the new item.
+  /// </summary>
+  [Serializable]
+  public class Poly2ExList : List<Poly2Ex>, ICloneable
+  {
+    #region CONSTRUCTORS
+
+    public Poly2ExList()
+    {
+    }
+
+    public Poly2ExList(int capacity)
+      : base(capacity)
+    {
+    }
+
+    /// <summary>
+    /// List holding the same item objects.
+    /// </summary>
+    public Poly2ExList(IEnumerable<Poly2Ex> items)
+      : base(items)
+    {
+    }
+
+    #endregion // CONSTRUCTORS
+
+    #region METHODS
+
+    /// <summary>
+    /// Appends the item and returns its index.
+    /// </summary>
+    public new int Add(Poly2Ex item)
+    {
+      base.Add(item);
+      return this.Count - 1;
+    }
+
+    /// <summary>
+    /// Deep copy: a new list of cloned items.
+    /// </summary>
+    public Poly2ExList Copy()
+    {
+      Poly2ExList list = new Poly2ExList(this.Count);
+      foreach (Poly2Ex item in this)
+        list.Add(item == null ? null : (Poly2Ex)item.Clone());
+      return list;
+    }
+
+    public virtual object Clone()
+    {
+      return this.Copy();
+    }
+
+    public void Transform(Matrix4 matrix)
+    {
+      foreach (Poly2Ex p in this)
+        p.Transform(matrix);
+    }
+
+    #endregion // METHODS
+  }
+}

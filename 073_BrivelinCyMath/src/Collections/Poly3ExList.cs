@@ -1,0 +1,109 @@
+using System;
+using System.Collections.Generic;
+using Torvolio.CyMath.Geo3D;
+
+namespace Torvolio.CyMath.Collections
+{
+  /// <summary>
+  /// List of 3D polygons with holes. Add returns the index of the new item.
+  /// </summary>
+  [Serializable]
+  public class Poly3ExList : List<Poly3Ex>, ICloneable
+  {
+    #region CONSTRUCTORS
+
+    public Poly3ExList()
+    {
+    }
+
+    public Poly3ExList(int capacity)
+      : base(capacity)
+    {
+    }
+
+    /// <summary>
+    /// List holding the same item objects.
+    /// </summary>
+    public Poly3ExList(IEnumerable<Poly3Ex> items)
+      : base(items)
+    {
+    }
+
+    #endregion // CONSTRUCTORS
+
+    #region METHODS
+
+    /// <summary>
+    /// Appends the item and returns its index.
+    /// </summary>
+    public new int Add(Poly3Ex item)
+    {
+      base.Add(item);
+      return this.Count - 1;
+    }
+
+    /// <summary>
+    /// Deep copy: a new list of cloned items.
+    /// </summary>
+    public Poly3ExList Copy()
+    {
+      Poly3ExList list = new Poly3ExList(this.Count);
+      foreach (Poly3Ex item in this)
+        list.Add(item == null ? null : (Poly3Ex)item.Clone());
+      return list;
+    }
+
+    public virtual object Clone()
+    {
+      return this.Copy();
+    }
+
+    /// <summary>
+    /// Sum of the areas.
+    /// </summary>
+    public double Area
+    {
+      get
+      {
+        double area = 0.0;
+        foreach (Poly3Ex p in this)
+          area += p.Area;
+        return area;
+      }
+    }
+
+    /// <summary>
+    /// Bounding box of all polygons.
+    /// </summary>
+    public BBox3 GetBBox()
+    {
+      BBox3 box = new BBox3();
+      foreach (Poly3Ex p in this)
+        box.AddBounds(p.GetBBox());
+      return box;
+    }
+
+    public void Translate(Vector3 translation)
+    {
+      foreach (Poly3Ex p in this)
+        p.Translate(translation);
+    }
+
+    /// <summary>
+    /// Rotates every polygon by angle around the axis through center.
+    /// </summary>
+    public void Rotate(Vector3 center, Vector3 axis, double angle)
+    {
+      foreach (Poly3Ex p in this)
+        p.Rotate(center, axis, angle);
+    }
+
+    public void Transform(Matrix4 matrix)
+    {
+      foreach (Poly3Ex p in this)
+        p.Transform(matrix);
+    }
+
+    #endregion // METHODS
+  }
+}

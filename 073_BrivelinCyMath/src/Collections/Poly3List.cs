@@ -1,0 +1,86 @@
+using System;
+using System.Collections.Generic;
+using Torvolio.CyMath.Geo3D;
+
+namespace Torvolio.CyMath.Collections
+{
+  /// <summary>
+  /// List of 3D polygons. Add returns the index of the new item.
+  /// </summary>
+  [Serializable]
+  public class Poly3List : List<Poly3>, ICloneable
+  {
+    #region CONSTRUCTORS
+
+    public Poly3List()
+    {
+    }
+
+    public Poly3List(int capacity)
+      : base(capacity)
+    {
+    }
+
+    /// <summary>
+    /// List holding the same item objects.
+    /// </summary>
+    public Poly3List(IEnumerable<Poly3> items)
+      : base(items)
+    {
+    }
+
+    #endregion // CONSTRUCTORS
+
+    #region METHODS
+
+    /// <summary>
+    /// Appends the item and returns its index.
+    /// </summary>
+    public new int Add(Poly3 item)
+    {
+      base.Add(item);
+      return this.Count - 1;
+    }
+
+    /// <summary>
+    /// Deep copy: a new list of cloned items.
+    /// </summary>
+    public Poly3List Copy()
+    {
+      Poly3List list = new Poly3List(this.Count);
+      foreach (Poly3 item in this)
+        list.Add(item == null ? null : (Poly3)item.Clone());
+      return list;
+    }
+
+    public virtual object Clone()
+    {
+      return this.Copy();
+    }
+
+    /// <summary>
+    /// Bounding box of all polygons.
+    /// </summary>
+    public BBox3 GetBBox()
+    {
+      BBox3 box = new BBox3();
+      foreach (Poly3 p in this)
+        box.AddBounds(p.Points.GetBBox());
+      return box;
+    }
+
+    public void Translate(Vector3 translation)
+    {
+      foreach (Poly3 p in this)
+        p.Translate(translation);
+    }
+
+    public void Transform(Matrix4 matrix)
+    {
+      foreach (Poly3 p in this)
+        p.Transform(matrix);
+    }
+
+    #endregion // METHODS
+  }
+}

@@ -1,0 +1,43 @@
+using System;
+
+namespace Torvolio.CyMath.Geo3D
+{
+  /// <summary>
+  /// 3D polygon class: members its callers use besides the main file.
+  /// </summary>
+  public partial class Poly3
+  {
+    /// <summary>
+    /// Empty polygon with room for pointCapacity points.
+    /// </summary>
+    public Poly3(int pointCapacity, bool closed)
+    {
+      this.points = new Torvolio.CyMath.Collections.Vector3List(pointCapacity);
+      this.closed = closed;
+    }
+
+    /// <summary>
+    /// Rectangle of width (x) and depth (y) around zero at z = 0, counter clockwise.
+    /// </summary>
+    public static Poly3 CreateShapeRectangular(double width, double depth)
+    {
+      return CreateShapeRectangular(width, depth, 0.0);
+    }
+
+    /// <summary>
+    /// The first point (null for an empty polygon).
+    /// </summary>
+    public Vector3 FirstPoint
+    {
+      get { return points.Count > 0 ? points[0] : null; }
+    }
+
+    /// <summary>
+    /// The last point (null for an empty polygon).
+    /// </summary>
+    public Vector3 LastPoint
+    {
+      get { return points.Count > 0 ? points[points.Count - 1] : null; }
+    }
+  }
+}

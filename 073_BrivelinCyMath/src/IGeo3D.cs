@@ -1,0 +1,15 @@
+using Torvolio.CyMath.Geo3D;
+
+namespace Torvolio.CyMath
+{
+  /// <summary>
+  /// 3D geometry object.
+  /// </summary>
+  public interface IGeo3D : ITransformable
+  {
+    /// <summary>
+    /// Gets the bounding box of the object.
+    /// </summary>
+    BBox3 GetBBox();
+  }
+}

@@ -1,0 +1,223 @@
+using System;
+
+namespace Torvolio.CyMath
+{
+  /// <summary>
+  /// Static math helpers: tolerant comparisons, rounding, trigonometry and the enums shared by the
+  /// geometry classes.
+  /// </summary>
+  public static class Util
+  {
+    #region ENUMS
+
+    /// <summary>
+    /// Coordinate axis or axis plane.
+    /// </summary>
+    public enum AxisType
+    {
+      None = -1,
+      X = 0,
+      Y = 1,
+      Z = 2,
+      XY = 3,
+      XZ = 4,
+      YZ = 5,
+      XAxis = X,
+      YAxis = Y,
+      ZAxis = Z,
+    }
+
+    /// <summary>
+    /// Orientation of a polygon, or the rule a tessellator uses to fill it.
+    /// </summary>
+    public enum WindingRule
+    {
+      None = 0,
+      Clockwise = 1,
+      CounterClockwise = 2,
+      Odd = 3,
+      NonZero = 4,
+      Positive = 5,
+      Negative = 6,
+      AbsGeqTwo = 7,
+      Undefined = None,
+      CCW = CounterClockwise,
+      CW = Clockwise,
+    }
+
+    /// <summary>
+    /// Plane a 3D polygon is flattened into.
+    /// </summary>
+    public enum PlaneType
+    {
+      PlaneSelf = 0,
+      PlaneXY = 1,
+      PlaneXZ = 2,
+      PlaneYZ = 3,
+      XY = PlaneXY,
+      XZ = PlaneXZ,
+      YZ = PlaneYZ,
+    }
+
+    /// <summary>
+    /// Side of a plane a point lies on (inside = against the normal).
+    /// </summary>
+    public enum PlaneSide
+    {
+      On = 0,
+      Inside = 1,
+      Outside = 2,
+      Below = Inside,
+      Above = Outside,
+      Positive = Outside,
+      Negative = Inside,
+    }
+
+    /// <summary>
+    /// Side of a directed line a point lies on.
+    /// </summary>
+    public enum VectorSide
+    {
+      On = 0,
+      Left = 1,
+      Right = 2,
+      None = On,
+    }
+
+    #endregion // ENUMS
+
+    #region CONSTANTS
+
+    /// <summary>
+    /// Default tolerance of NearEqual/NearZero.
+    /// </summary>
+    public const double Epsilon = 1E-06;
+    public const double Epsilon6 = 1E-06;
+    public const double Epsilon8 = 1E-08;
+    public const double fEps = 1E-06;
+
+    public const double PI = Math.PI;
+    public const double PI_HALF = 0.5 * Math.PI;
+    public const double PI_Half = PI_HALF;
+    public const double HalfPi = PI_HALF;
+    public const double QuarterPi = 0.25 * Math.PI;
+    public const double Two_PI = 2.0 * Math.PI;
+    public const double RadiansPerDegree = Math.PI / 180.0;
+    public const double DegreesPerRadian = 180.0 / Math.PI;
+    public const double DEGREES_TO_RADIANS = RadiansPerDegree;
+
+    #endregion // CONSTANTS
+
+    #region Comparisons
+
+    public static bool NearZero(double value)
+    {
+      return Math.Abs(value) < Epsilon;
+    }
+
+    public static bool NearZero(double value, double tolerance)
+    {
+      return Math.Abs(value) < tolerance;
+    }
+
+    public static bool NearEqual(double a, double b)
+    {
+      return Math.Abs(a - b) < Epsilon;
+    }
+
+    public static bool NearEqual(double a, double b, double tolerance)
+    {
+      return Math.Abs(a - b) < tolerance;
+    }
+
+    public static double Abs(double value) { return Math.Abs(value); }
+    public static int Abs(int value) { return Math.Abs(value); }
+    public static double Min(double a, double b) { return Math.Min(a, b); }
+    public static int Min(int a, int b) { return Math.Min(a, b); }
+    public static double Min(double a, double b, double c) { return Math.Min(a, Math.Min(b, c)); }
+    public static double Max(double a, double b) { return Math.Max(a, b); }
+    public static int Max(int a, int b) { return Math.Max(a, b); }
+    public static double Max(double a, double b, double c) { return Math.Max(a, Math.Max(b, c)); }
+
+    #endregion // Comparisons
+
+    #region Rounding
+
+    public static double Round(double value)
+    {
+      return Math.Round(value);
+    }
+
+    public static double Round(double value, int digits)
+    {
+      return Math.Round(value, digits);
+    }
+
+    public static int RoundToInt(double value)
+    {
+      return (int)Math.Round(value);
+    }
+
+    /// <summary>
+    /// Rounds up to the next whole number.
+    /// </summary>
+    public static double RoundUp(double value)
+    {
+      return Math.Ceiling(value);
+    }
+
+    /// <summary>
+    /// Rounds up to the given number of decimal digits.
+    /// </summary>
+    public static double RoundUp(double value, int digits)
+    {
+      double f = Math.Pow(10.0, digits);
+      return Math.Ceiling(value * f) / f;
+    }
+
+    #endregion // Rounding
+
+    #region Trigonometry
+
+    public static double Sqrt(double value) { return Math.Sqrt(value); }
+    public static double Sqr(double value) { return value * value; }
+    public static double Sin(double angle) { return Math.Sin(angle); }
+    public static double Cos(double angle) { return Math.Cos(angle); }
+    public static double Tan(double angle) { return Math.Tan(angle); }
+    public static double ASin(double value) { return Math.Asin(Math.Max(-1.0, Math.Min(1.0, value))); }
+    public static double ACos(double value) { return Math.Acos(Math.Max(-1.0, Math.Min(1.0, value))); }
+    public static double Atan(double value) { return Math.Atan(value); }
+    public static double Atan2(double y, double x) { return Math.Atan2(y, x); }
+
+    public static double DegreesToRadians(double degrees) { return degrees * RadiansPerDegree; }
+    public static double RadiansToDegrees(double radians) { return radians * DegreesPerRadian; }
+
+    /// <summary>
+    /// Brings an angle into [0, 2*PI).
+    /// </summary>
+    public static double NormalizeAngle(double angle)
+    {
+      angle %= Two_PI;
+      if (angle < 0.0)
+        angle += Two_PI;
+      if (angle >= Two_PI)
+        angle -= Two_PI;
+      return angle;
+    }
+
+    /// <summary>
+    /// Wraps an index into [0, count).
+    /// </summary>
+    public static int NormalizeIndex(int index, int count)
+    {
+      if (count <= 0)
+        return 0;
+      index %= count;
+      if (index < 0)
+        index += count;
+      return index;
+    }
+
+    #endregion // Trigonometry
+  }
+}
