@@ -21,10 +21,6 @@ Partial Public Class Steuerelement
 
 #Region "Definition des allgemeinen Wandaufbaus"
 
-    ''' <summary>
-    ''' Objektvariable der Klasse Wandaufbau
-    ''' </summary>
-    Dim WA As Wandaufbau_TORVOLIO
 #End Region
 
     ''' <summary>
@@ -58,35 +54,35 @@ Partial Public Class Steuerelement
 
     Public Property Bezeichnung() As String
         Get
-            Return WA.Bezeichnung
+            Return a.Bezeichnung
         End Get
         Set(ByVal value As String)
-            WA.Bezeichnung = value
+            a.Bezeichnung = value
         End Set
     End Property
     Public Property UWert() As Single
         Get
-            Return WA.UWert
+            Return a.UWert
         End Get
         Set(ByVal value As Single)
-            WA.UWert = value
+            a.UWert = value
         End Set
     End Property
     Public Property RSEWert() As Single
         Get
-            ' Assigning to the property name returns the same value as Return WA.RSEWert.
-            RSEWert = WA.RSEWert
+            ' Assigning to the property name returns the same value as Return a.RSEWert.
+            RSEWert = a.RSEWert
         End Get
         Set(ByVal value As Single)
-            WA.RSEWert = value
+            a.RSEWert = value
         End Set
     End Property
     Public Property RSIWert() As Single
         Get
-            Return WA.RSIWert
+            Return a.RSIWert
         End Get
         Set(ByVal value As Single)
-            WA.RSIWert = value
+            a.RSIWert = value
         End Set
     End Property
     ''' <summary>
@@ -95,10 +91,10 @@ Partial Public Class Steuerelement
     ''' </summary>
     Public Property Typ() As Single
         Get
-            Return WA.Typ
+            Return a.Typ
         End Get
         Set(ByVal value As Single)
-            WA.Typ = value
+            a.Typ = value
         End Set
     End Property
 
@@ -108,10 +104,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Default Public Property Prozent(ByVal Nr As Integer) As Single
         Get
-            Return WA.Prozent(Nr)
+            Return a.Prozent(Nr)
         End Get
         Set(ByVal value As Single)
-            WA.Prozent(Nr) = value
+            a.Prozent(Nr) = value
         End Set
     End Property
 
@@ -123,10 +119,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_Material(ByVal Bereich As Integer, ByVal Schicht As Integer) As String
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).Material
+            Return a.Schichtaufbau(Bereich, Schicht).Material
         End Get
         Set(ByVal value As String)
-            WA.Schichtaufbau(Bereich, Schicht).Material = value
+            a.Schichtaufbau(Bereich, Schicht).Material = value
         End Set
     End Property
 
@@ -136,10 +132,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_Dichte(ByVal Bereich As Integer, ByVal Schicht As Integer) As Single
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).Dichte
+            Return a.Schichtaufbau(Bereich, Schicht).Dichte
         End Get
         Set(ByVal value As Single)
-            WA.Schichtaufbau(Bereich, Schicht).Dichte = value
+            a.Schichtaufbau(Bereich, Schicht).Dichte = value
         End Set
     End Property
 
@@ -149,10 +145,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_Lambda(ByVal Bereich As Integer, ByVal Schicht As Integer) As Single
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).Lambda
+            Return a.Schichtaufbau(Bereich, Schicht).Lambda
         End Get
         Set(ByVal value As Single)
-            WA.Schichtaufbau(Bereich, Schicht).Lambda = value
+            a.Schichtaufbau(Bereich, Schicht).Lambda = value
         End Set
     End Property
 
@@ -162,10 +158,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_CWirk(ByVal Bereich As Integer, ByVal Schicht As Integer) As Single
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).CWirk
+            Return a.Schichtaufbau(Bereich, Schicht).CWirk
         End Get
         Set(ByVal value As Single)
-            WA.Schichtaufbau(Bereich, Schicht).CWirk = value
+            a.Schichtaufbau(Bereich, Schicht).CWirk = value
         End Set
     End Property
 
@@ -175,10 +171,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_Dicke(ByVal Bereich As Integer, ByVal Schicht As Integer) As Single
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).Dicke
+            Return a.Schichtaufbau(Bereich, Schicht).Dicke
         End Get
         Set(ByVal value As Single)
-            WA.Schichtaufbau(Bereich, Schicht).Dicke = value
+            a.Schichtaufbau(Bereich, Schicht).Dicke = value
         End Set
     End Property
 
@@ -188,10 +184,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_Muster(ByVal Bereich As Integer, ByVal Schicht As Integer) As Single
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).Muster
+            Return a.Schichtaufbau(Bereich, Schicht).Muster
         End Get
         Set(ByVal value As Single)
-            WA.Schichtaufbau(Bereich, Schicht).Muster = value
+            a.Schichtaufbau(Bereich, Schicht).Muster = value
         End Set
     End Property
 
@@ -203,7 +199,7 @@ Partial Public Class Steuerelement
         Get
             ' This is read-only and derived from Muster. To change the colour, change
             ' Schicht_Muster. The same applies to Schicht_BackColor and Schicht_HatchStyle.
-            Return Funktion_Hatch_FillColor(WA.Schichtaufbau(Bereich, Schicht).Muster)
+            Return Funktion_Hatch_FillColor(a.Schichtaufbau(Bereich, Schicht).Muster)
         End Get
     End Property
 
@@ -213,7 +209,7 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public ReadOnly Property Schicht_BackColor(ByVal Bereich As Integer, ByVal Schicht As Integer) As System.Drawing.Color
         Get
-            Return Funktion_Hatch_BackColor(WA.Schichtaufbau(Bereich, Schicht).Muster)
+            Return Funktion_Hatch_BackColor(a.Schichtaufbau(Bereich, Schicht).Muster)
         End Get
     End Property
 
@@ -223,7 +219,7 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public ReadOnly Property Schicht_HatchStyle(ByVal Bereich As Integer, ByVal Schicht As Integer) As System.Drawing.Drawing2D.HatchStyle
         Get
-            Return Funktion_Hatch_Style(WA.Schichtaufbau(Bereich, Schicht).Muster)
+            Return Funktion_Hatch_Style(a.Schichtaufbau(Bereich, Schicht).Muster)
         End Get
     End Property
 
@@ -233,10 +229,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_MueMin(ByVal Bereich As Integer, ByVal Schicht As Integer) As Single
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).MueMin
+            Return a.Schichtaufbau(Bereich, Schicht).MueMin
         End Get
         Set(ByVal value As Single)
-            WA.Schichtaufbau(Bereich, Schicht).MueMin = value
+            a.Schichtaufbau(Bereich, Schicht).MueMin = value
         End Set
     End Property
 
@@ -246,10 +242,10 @@ Partial Public Class Steuerelement
     ''' <remarks></remarks>
     Public Property Schicht_MueMax(ByVal Bereich As Integer, ByVal Schicht As Integer) As Single
         Get
-            Return WA.Schichtaufbau(Bereich, Schicht).MueMax
+            Return a.Schichtaufbau(Bereich, Schicht).MueMax
         End Get
         Set(ByVal value As Single)
-            WA.Schichtaufbau(Bereich, Schicht).MueMax = value
+            a.Schichtaufbau(Bereich, Schicht).MueMax = value
         End Set
     End Property
 #End Region
@@ -260,91 +256,91 @@ Partial Public Class Steuerelement
 
     Public Property Klima_Tau_Temp_Innen() As Single
         Get
-            Return WA.Klima.Tau_Temp_Innen
+            Return a.Klima.Tau_Temp_Innen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Tau_Temp_Innen = value
+            a.Klima.Tau_Temp_Innen = value
         End Set
     End Property
 
     Public Property Klima_Tau_Temp_Aussen() As Single
         Get
-            Return WA.Klima.Tau_Temp_Aussen
+            Return a.Klima.Tau_Temp_Aussen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Tau_Temp_Aussen = value
+            a.Klima.Tau_Temp_Aussen = value
         End Set
     End Property
 
     Public Property Klima_Tau_Feucht_Innen() As Single
         Get
-            Return WA.Klima.Tau_Feucht_Innen
+            Return a.Klima.Tau_Feucht_Innen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Tau_Feucht_Innen = value
+            a.Klima.Tau_Feucht_Innen = value
         End Set
     End Property
 
     Public Property Klima_Tau_Feucht_Aussen() As Single
         Get
-            Return WA.Klima.Tau_Feucht_Aussen
+            Return a.Klima.Tau_Feucht_Aussen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Tau_Feucht_Aussen = value
+            a.Klima.Tau_Feucht_Aussen = value
         End Set
     End Property
 
     Public Property Klima_Tau_Dauer() As Single
         Get
-            Return WA.Klima.Tau_Dauer
+            Return a.Klima.Tau_Dauer
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Tau_Dauer = value
+            a.Klima.Tau_Dauer = value
         End Set
     End Property
 
     Public Property Klima_Dunst_Temp_Innen() As Single
         Get
-            Return WA.Klima.Dunst_Temp_Innen
+            Return a.Klima.Dunst_Temp_Innen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Dunst_Temp_Innen = value
+            a.Klima.Dunst_Temp_Innen = value
         End Set
     End Property
 
     Public Property Klima_Dunst_Temp_Aussen() As Single
         Get
-            Return WA.Klima.Dunst_Temp_Aussen
+            Return a.Klima.Dunst_Temp_Aussen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Dunst_Temp_Aussen = value
+            a.Klima.Dunst_Temp_Aussen = value
         End Set
     End Property
 
     Public Property Klima_Dunst_Feucht_Innen() As Single
         Get
-            Return WA.Klima.Dunst_Feucht_Innen
+            Return a.Klima.Dunst_Feucht_Innen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Dunst_Feucht_Innen = value
+            a.Klima.Dunst_Feucht_Innen = value
         End Set
     End Property
 
     Public Property Klima_Dunst_Feucht_Aussen() As Single
         Get
-            Return WA.Klima.Dunst_Feucht_Aussen
+            Return a.Klima.Dunst_Feucht_Aussen
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Dunst_Feucht_Aussen = value
+            a.Klima.Dunst_Feucht_Aussen = value
         End Set
     End Property
 
     Public Property Klima_Dunst_Dauer() As Single
         Get
-            Return WA.Klima.Dunst_Dauer
+            Return a.Klima.Dunst_Dauer
         End Get
         Set(ByVal value As Single)
-            WA.Klima.Dunst_Dauer = value
+            a.Klima.Dunst_Dauer = value
         End Set
     End Property
 
@@ -389,7 +385,7 @@ Partial Public Class Steuerelement
         ' The whole control is redrawn on resize and painted in one double-buffered pass in
         ' OnPaint, which avoids flicker from a separate background erase.
         Me.SetStyle(ControlStyles.UserPaint Or ControlStyles.ResizeRedraw Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer, True)
-        ' Clear sizes the arrays of WA and sets the defaults. It has to run before
+        ' Clear sizes the arrays of a and sets the defaults. It has to run before
         ' Alles_Aktualisieren or any property that indexes those arrays.
         Clear()
         Alles_Aktualisieren()
@@ -405,9 +401,9 @@ Partial Public Class Steuerelement
     ''' </summary>
     Public Sub Clear()
         ' Variabel: Prozent auf Null Setzen - um neuaufbau der Datei zu ermöglichen
-        ReDim WA.Prozent(4)
+        ReDim a.Prozent(4)
         ' Variable: Schichtaufbau auf Null Setzen - um neuaufbau der Datei zu ermöglichen
-        ReDim WA.Schichtaufbau(4, 15)
+        ReDim a.Schichtaufbau(4, 15)
 
 #Region "Laden der Material-Datenbank (noch keine Datenbankanagindung"
 
@@ -450,26 +446,26 @@ Partial Public Class Steuerelement
 
 #End Region
 
-        WA.Typ = 0
-        WA.UWert = 0
+        a.Typ = 0
+        a.UWert = 0
         ' The inner and outer surface resistances default to 0.13 and 0.04. UWert starts at 0
         ' until it is set.
-        WA.RSIWert = 0.13
-        WA.RSEWert = 0.04
+        a.RSIWert = 0.13
+        a.RSEWert = 0.04
         ' Default climate for the condensation check: inside 20 degrees at 50 percent, outside -10
         ' degrees at 80 percent, duration 1440.
-        WA.Klima.Tau_Temp_Innen = 20
-        WA.Klima.Tau_Temp_Aussen = -10
-        WA.Klima.Tau_Feucht_Innen = 50
-        WA.Klima.Tau_Feucht_Aussen = 80
-        WA.Klima.Tau_Dauer = 1440
+        a.Klima.Tau_Temp_Innen = 20
+        a.Klima.Tau_Temp_Aussen = -10
+        a.Klima.Tau_Feucht_Innen = 50
+        a.Klima.Tau_Feucht_Aussen = 80
+        a.Klima.Tau_Dauer = 1440
         ' Default climate for the drying period: 12 degrees and 70 percent on both sides, duration
         ' 2160. Clear restores these values every time.
-        WA.Klima.Dunst_Temp_Innen = 12
-        WA.Klima.Dunst_Temp_Aussen = 12
-        WA.Klima.Dunst_Feucht_Innen = 70
-        WA.Klima.Dunst_Feucht_Aussen = 70
-        WA.Klima.Dunst_Dauer = 2160
+        a.Klima.Dunst_Temp_Innen = 12
+        a.Klima.Dunst_Temp_Aussen = 12
+        a.Klima.Dunst_Feucht_Innen = 70
+        a.Klima.Dunst_Feucht_Aussen = 70
+        a.Klima.Dunst_Dauer = 2160
         ' Füllbox: Bauteiltyp
         Auswahl_fuellen_Typ()
         ' Füllbox: Wandschichten

@@ -285,6 +285,115 @@ Partial Public Class Steuerelement
     End Sub
 
 
+    ''' <summary>
+    ''' Reads the material catalogue from Pfad_Material into the material arrays and the two trees.
+    ''' Materialgruppen.txt lists the standard groups, one "Name;File" a line, and
+    ''' Herstellergruppen.txt the manufacturer groups, one "Name;File;Picture" a line, at most 20
+    ''' each. A group file holds one material a line, at most 300:
+    ''' "Bezeichnung;Dichte;Lambda;CWirk;MueMin;MueMax;Schraffur", manufacturer files followed by
+    ''' ";Dicke;Bild;Flyer". Numbers are read in the current culture. A group node has the group
+    ''' number as Name and 0 as Tag, a material node the group number as Name and the material
+    ''' number as Tag. Missing files leave the trees empty.
+    ''' </summary>
+    Private Sub Material_Datein_lesen()
+        TreeView_DIN.Nodes.Clear()
+        TreeView_Hersteller.Nodes.Clear()
+        DB_MaterialgruppenAnzahl = 0
+        DB_MaterialHerstellergruppenAnzahl = 0
+        Dim liste As String = System.IO.Path.Combine(VB_Pfad_Material, "Materialgruppen.txt")
+        If System.IO.File.Exists(liste) Then
+            For Each zeile As String In System.IO.File.ReadAllLines(liste)
+                Dim f() As String = zeile.Split(";"c)
+                If f.Length < 2 OrElse DB_MaterialgruppenAnzahl >= 20 Then Continue For
+                DB_MaterialgruppenAnzahl += 1
+                Dim g As Integer = CInt(DB_MaterialgruppenAnzahl)
+                DB_Materialgruppen(g) = f(0)
+                DB_MaterialgruppenDatei(g) = f(1)
+                Dim gruppe As TreeNode = TreeView_DIN.Nodes.Add(CStr(g), f(0))
+                gruppe.Tag = "0"
+                Dim datei As String = System.IO.Path.Combine(VB_Pfad_Material, f(1))
+                If Not System.IO.File.Exists(datei) Then Continue For
+                Dim m As Integer = 0
+                For Each eintrag As String In System.IO.File.ReadAllLines(datei)
+                    Dim w() As String = eintrag.Split(";"c)
+                    If w.Length < 7 OrElse m >= 300 Then Continue For
+                    m += 1
+                    VB_BT_BEZEICHNUNG(g, m) = w(0)
+                    VB_BT_DICHTE(g, m) = CSng(w(1))
+                    VB_BT_Lambda(g, m) = CSng(w(2))
+                    VB_BT_CWIRK(g, m) = CSng(w(3))
+                    VB_BT_MueMin(g, m) = CSng(w(4))
+                    VB_BT_MueMax(g, m) = CSng(w(5))
+                    VB_BT_Schraffur(g, m) = CSng(w(6))
+                    gruppe.Nodes.Add(CStr(g), w(0)).Tag = CStr(m)
+                Next
+            Next
+        End If
+        liste = System.IO.Path.Combine(VB_Pfad_Material, "Herstellergruppen.txt")
+        If System.IO.File.Exists(liste) Then
+            For Each zeile As String In System.IO.File.ReadAllLines(liste)
+                Dim f() As String = zeile.Split(";"c)
+                If f.Length < 2 OrElse DB_MaterialHerstellergruppenAnzahl >= 20 Then Continue For
+                DB_MaterialHerstellergruppenAnzahl += 1
+                Dim g As Integer = CInt(DB_MaterialHerstellergruppenAnzahl)
+                DB_MaterialHerstellergruppen(g) = f(0)
+                DB_MaterialHerstellergruppenDatei(g) = f(1)
+                If f.Length > 2 Then DB_MaterialHerstellergruppenBild(g) = f(2)
+                Dim gruppe As TreeNode = TreeView_Hersteller.Nodes.Add(CStr(g), f(0))
+                gruppe.Tag = "0"
+                Dim datei As String = System.IO.Path.Combine(VB_Pfad_Material, f(1))
+                If Not System.IO.File.Exists(datei) Then Continue For
+                Dim m As Integer = 0
+                For Each eintrag As String In System.IO.File.ReadAllLines(datei)
+                    Dim w() As String = eintrag.Split(";"c)
+                    If w.Length < 10 OrElse m >= 300 Then Continue For
+                    m += 1
+                    VB_BT_Hersteller_BEZEICHNUNG(g, m) = w(0)
+                    VB_BT_Hersteller_DICHTE(g, m) = CSng(w(1))
+                    VB_BT_Hersteller_Lambda(g, m) = CSng(w(2))
+                    VB_BT_Hersteller_CWIRK(g, m) = CSng(w(3))
+                    VB_BT_Hersteller_MueMin(g, m) = CSng(w(4))
+                    VB_BT_Hersteller_MueMax(g, m) = CSng(w(5))
+                    VB_BT_Hersteller_Schraffur(g, m) = CSng(w(6))
+                    VB_BT_Hersteller_Dicke(g, m) = CSng(w(7))
+                    VB_BT_Hersteller_Bild(g, m) = CSng(w(8))
+                    VB_BT_Hersteller_Flyer(g, m) = w(9)
+                    gruppe.Nodes.Add(CStr(g), w(0)).Tag = CStr(m)
+                Next
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Puts material number material of standard group E0 into the fields of the layer selection; a
+    ''' group node (material 0) or an empty entry changes nothing.
+    ''' </summary>
+    Private Sub TreeView_DIN_Selektieren(ByVal E0 As Single, ByVal material As Single)
+        If material < 1 OrElse VB_BT_BEZEICHNUNG(E0, material) = "" Then Exit Sub
+        TextBox_Schichtauswahl_Bezeichnung.Text = VB_BT_BEZEICHNUNG(E0, material)
+        TextBox_Schichtauswahl_Dichte.Text = VB_BT_DICHTE(E0, material)
+        TextBox_Schichtauswahl_Lambda.Text = VB_BT_Lambda(E0, material)
+        TextBox_Schichtauswahl_C.Text = VB_BT_CWIRK(E0, material)
+        TextBox_Schichtauswahl_MueMin.Text = VB_BT_MueMin(E0, material)
+        TextBox_Schichtauswahl_MueMax.Text = VB_BT_MueMax(E0, material)
+        TextBox_Schichtauswahl_Schraffur.Text = VB_BT_Schraffur(E0, material)
+    End Sub
+
+    ''' <summary>
+    ''' As TreeView_DIN_Selektieren for the manufacturer catalogue, which also gives the thickness.
+    ''' </summary>
+    Private Sub TreeView_Hersteller_Selektieren(ByVal E0 As Single, ByVal material As Single)
+        If material < 1 OrElse VB_BT_Hersteller_BEZEICHNUNG(E0, material) = "" Then Exit Sub
+        TextBox_Schichtauswahl_Bezeichnung.Text = VB_BT_Hersteller_BEZEICHNUNG(E0, material)
+        TextBox_Schichtauswahl_Dichte.Text = VB_BT_Hersteller_DICHTE(E0, material)
+        TextBox_Schichtauswahl_Lambda.Text = VB_BT_Hersteller_Lambda(E0, material)
+        TextBox_Schichtauswahl_C.Text = VB_BT_Hersteller_CWIRK(E0, material)
+        TextBox_Schichtauswahl_MueMin.Text = VB_BT_Hersteller_MueMin(E0, material)
+        TextBox_Schichtauswahl_MueMax.Text = VB_BT_Hersteller_MueMax(E0, material)
+        TextBox_Schichtauswahl_Schraffur.Text = VB_BT_Hersteller_Schraffur(E0, material)
+        TextBox_Schichtauswahl_Dicke.Text = VB_BT_Hersteller_Dicke(E0, material)
+    End Sub
+
     Private Sub Referenzbauteil_Auswahl(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Auswahl_Typ.SelectedIndexChanged
         Dim i As Integer
 
@@ -340,6 +449,79 @@ Partial Public Class Steuerelement
         End Select
         ' The refresh comes after both resistances are set, so the moisture diagram uses the new
         ' values.
+        Alles_Aktualisieren()
+    End Sub
+
+
+    ''' <summary>
+    ''' Layer slot of the row selected in the layer table of region index (1 to 4): row r shows
+    ''' layer r + 1.
+    ''' </summary>
+    Private Function Ausgewaehlte_Schicht(ByVal index As Integer) As Integer
+        Select Case index
+            Case 1
+                Return Schichtentabelle_Schichtbereich_1.Row + 1
+            Case 2
+                Return Schichtentabelle_Schichtbereich_2.Row + 1
+            Case 3
+                Return Schichtentabelle_Schichtbereich_3.Row + 1
+            Case Else
+                Return Schichtentabelle_Schichtbereich_4.Row + 1
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Opens the edit box with the values of the selected layer of the region on the current tab.
+    ''' </summary>
+    Private Sub Button_Schicht_Editieren_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_1_2.Click, Button_2_2.Click, Button_3_2.Click, Button_4_2.Click
+        Dim index As Integer = TabSchichtbereiche.SelectedTab.Index + 1
+        Dim pos As Integer = Ausgewaehlte_Schicht(index)
+
+        TextBox_Schicht_Bezeichnung.Text = a.Schichtaufbau(index, pos).Material
+        TextBox_Schicht_Dichte.Text = a.Schichtaufbau(index, pos).Dichte
+        TextBox_Schicht_Lambda.Text = a.Schichtaufbau(index, pos).Lambda
+        TextBox_Schicht_C.Text = a.Schichtaufbau(index, pos).CWirk
+        TextBox_Schicht_Dicke.Text = a.Schichtaufbau(index, pos).Dicke
+        TextBox_Schicht_MueMin.Text = a.Schichtaufbau(index, pos).MueMin
+        TextBox_Schicht_MueMax.Text = a.Schichtaufbau(index, pos).MueMax
+        For n As Integer = 0 To Combo_Schicht_Schraffur.Items.Count - 1
+            If GetItemData(Combo_Schicht_Schraffur, n) = a.Schichtaufbau(index, pos).Muster Then
+                Combo_Schicht_Schraffur.SelectedIndex = n
+            End If
+        Next
+        Box_Schicht_editieren.Visible = True
+    End Sub
+
+    ''' <summary>
+    ''' Writes the values of the edit box back into the selected layer and closes the box.
+    ''' </summary>
+    Private Sub Button_Schicht_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Schicht_OK.Click
+        Dim index As Integer = TabSchichtbereiche.SelectedTab.Index + 1
+        Dim pos As Integer = Ausgewaehlte_Schicht(index)
+
+        Box_Schicht_editieren.Visible = False
+        a.Schichtaufbau(index, pos).Material = TextBox_Schicht_Bezeichnung.Text
+        a.Schichtaufbau(index, pos).Dichte = CSng(TextBox_Schicht_Dichte.Value)
+        a.Schichtaufbau(index, pos).Lambda = CSng(TextBox_Schicht_Lambda.Value)
+        a.Schichtaufbau(index, pos).CWirk = CSng(TextBox_Schicht_C.Value)
+        a.Schichtaufbau(index, pos).Dicke = CSng(TextBox_Schicht_Dicke.Value)
+        a.Schichtaufbau(index, pos).MueMin = CSng(TextBox_Schicht_MueMin.Value)
+        a.Schichtaufbau(index, pos).MueMax = CSng(TextBox_Schicht_MueMax.Value)
+        If Combo_Schicht_Schraffur.SelectedIndex >= 0 Then
+            a.Schichtaufbau(index, pos).Muster = GetItemData(Combo_Schicht_Schraffur, Combo_Schicht_Schraffur.SelectedIndex)
+        End If
+
+        Alles_Aktualisieren()
+    End Sub
+
+    ''' <summary>
+    ''' Empties the selected layer slot; an empty slot is left out of the diagram and adds nothing to
+    ''' the U-value.
+    ''' </summary>
+    Private Sub Button_Schicht_Loeschen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_1_3.Click, Button_2_3.Click, Button_3_3.Click, Button_4_3.Click
+        Dim index As Integer = TabSchichtbereiche.SelectedTab.Index + 1
+
+        a.Schichtaufbau(index, Ausgewaehlte_Schicht(index)) = New VarSchichtaufbau
         Alles_Aktualisieren()
     End Sub
 

@@ -3,11 +3,9 @@ Imports DLL_6946
 Partial Public Class Steuerelement
     Inherits System.Windows.Forms.UserControl
 
-    Private Daten As VarSE
-
     ''' <summary>
     ''' Rebuilds the moisture diagram from scratch for the area on the selected tab, using the
-    ''' climate and surface resistance values in Daten. Any exception ends the redraw silently.
+    ''' climate and surface resistance values in a. Any exception ends the redraw silently.
     ''' Because Clear runs first, the diagram can then stay empty.
     ''' </summary>
     Private Sub Grafik_Aktualisieren()
@@ -20,30 +18,30 @@ Partial Public Class Steuerelement
             Dim i_von As Integer
             Dim i_bis As Integer
             For i = 1 To 15
-                If Daten.Schichtaufbau(1, i).Material <> "" Then
+                If a.Schichtaufbau(1, i).Material <> "" Then
                     Button_1_1.ForeColor = Color.Black
                 End If
-                If Daten.Schichtaufbau(2, i).Material <> "" Then
+                If a.Schichtaufbau(2, i).Material <> "" Then
                 End If
-                If Daten.Schichtaufbau(3, i).Material <> "" Then
+                If a.Schichtaufbau(3, i).Material <> "" Then
                 End If
-                If Daten.Schichtaufbau(4, i).Material <> "" Then
+                If a.Schichtaufbau(4, i).Material <> "" Then
                 End If
             Next i
             ' Surface resistances and climate values must be set before the layers are added and
             ' Aktualisieren is called.
-            GlaserControl1.RSI = Daten.RSIWert
-            GlaserControl1.RSE = Daten.RSEWert
-            GlaserControl1.Tau_Temp_Innen = Daten.Klima.Tau_Temp_Innen
-            GlaserControl1.Tau_Temp_Aussen = Daten.Klima.Tau_Temp_Aussen
-            GlaserControl1.Tau_Feucht_Innen = Daten.Klima.Tau_Feucht_Innen
-            GlaserControl1.Tau_Feucht_Aussen = Daten.Klima.Tau_Feucht_Aussen
-            GlaserControl1.Tau_Dauer = Daten.Klima.Tau_Dauer
-            GlaserControl1.Dunst_Temp_Innen = Daten.Klima.Dunst_Temp_Innen
-            GlaserControl1.Dunst_Temp_Aussen = Daten.Klima.Dunst_Temp_Aussen
-            GlaserControl1.Dunst_Feucht_Innen = Daten.Klima.Dunst_Feucht_Innen
-            GlaserControl1.Dunst_Feucht_Aussen = Daten.Klima.Dunst_Feucht_Aussen
-            GlaserControl1.Dunst_Dauer = Daten.Klima.Dunst_Dauer
+            GlaserControl1.RSI = a.RSIWert
+            GlaserControl1.RSE = a.RSEWert
+            GlaserControl1.Tau_Temp_Innen = a.Klima.Tau_Temp_Innen
+            GlaserControl1.Tau_Temp_Aussen = a.Klima.Tau_Temp_Aussen
+            GlaserControl1.Tau_Feucht_Innen = a.Klima.Tau_Feucht_Innen
+            GlaserControl1.Tau_Feucht_Aussen = a.Klima.Tau_Feucht_Aussen
+            GlaserControl1.Tau_Dauer = a.Klima.Tau_Dauer
+            GlaserControl1.Dunst_Temp_Innen = a.Klima.Dunst_Temp_Innen
+            GlaserControl1.Dunst_Temp_Aussen = a.Klima.Dunst_Temp_Aussen
+            GlaserControl1.Dunst_Feucht_Innen = a.Klima.Dunst_Feucht_Innen
+            GlaserControl1.Dunst_Feucht_Aussen = a.Klima.Dunst_Feucht_Aussen
+            GlaserControl1.Dunst_Dauer = a.Klima.Dunst_Dauer
             GlaserControl1.Typ = Auswahl_Typ.Text
             ' Tab indices start at 0 and areas at 1. Any tab beyond the fourth falls back to area
             ' 1.
@@ -55,50 +53,50 @@ Partial Public Class Steuerelement
                     ' An empty Material marks an unused slot. Counting only the filled slots gives
                     ' the diagram consecutive layer numbers from 1, even with gaps between rows.
                     For i = 1 To 15
-                        If Daten.Schichtaufbau(1, i).Material <> "" Then
+                        If a.Schichtaufbau(1, i).Material <> "" Then
                             bereich += 1
                             i_von = 1
                             i_bis = i
-                            GlaserControl1.Add(bereich, Daten.Schichtaufbau(i_von, i_bis).Material, Daten.Schichtaufbau(i_von, i_bis).Dichte, Daten.Schichtaufbau(i_von, i_bis).Dicke, Daten.Schichtaufbau(i_von, i_bis).Lambda, Daten.Schichtaufbau(i_von, i_bis).MueMin, Daten.Schichtaufbau(i_von, i_bis).MueMax, Daten.Schichtaufbau(i_von, i_bis).Muster)
+                            GlaserControl1.Add(bereich, a.Schichtaufbau(i_von, i_bis).Material, a.Schichtaufbau(i_von, i_bis).Dichte, a.Schichtaufbau(i_von, i_bis).Dicke, a.Schichtaufbau(i_von, i_bis).Lambda, a.Schichtaufbau(i_von, i_bis).MueMin, a.Schichtaufbau(i_von, i_bis).MueMax, a.Schichtaufbau(i_von, i_bis).Muster)
                         End If
                     Next
-                    GlaserControl1.Prozent = Daten.Prozent(1)
+                    GlaserControl1.Prozent = a.Prozent(1)
                     GlaserControl1.Schichtbereich = "1"
                 Case 2
                     bereich = 0
                     For i = 1 To 15
-                        If Daten.Schichtaufbau(2, i).Material <> "" Then
+                        If a.Schichtaufbau(2, i).Material <> "" Then
                             bereich += 1
                             i_von = 2
                             i_bis = i
-                            GlaserControl1.Add(bereich, Daten.Schichtaufbau(i_von, i_bis).Material, Daten.Schichtaufbau(i_von, i_bis).Dichte, Daten.Schichtaufbau(i_von, i_bis).Dicke, Daten.Schichtaufbau(i_von, i_bis).Lambda, Daten.Schichtaufbau(i_von, i_bis).MueMin, Daten.Schichtaufbau(i_von, i_bis).MueMax, Daten.Schichtaufbau(i_von, i_bis).Muster)
+                            GlaserControl1.Add(bereich, a.Schichtaufbau(i_von, i_bis).Material, a.Schichtaufbau(i_von, i_bis).Dichte, a.Schichtaufbau(i_von, i_bis).Dicke, a.Schichtaufbau(i_von, i_bis).Lambda, a.Schichtaufbau(i_von, i_bis).MueMin, a.Schichtaufbau(i_von, i_bis).MueMax, a.Schichtaufbau(i_von, i_bis).Muster)
                         End If
                     Next
-                    GlaserControl1.Prozent = Daten.Prozent(2)
+                    GlaserControl1.Prozent = a.Prozent(2)
                     GlaserControl1.Schichtbereich = "2"
                 Case 3
                     bereich = 0
                     For i = 1 To 15
-                        If Daten.Schichtaufbau(3, i).Material <> "" Then
+                        If a.Schichtaufbau(3, i).Material <> "" Then
                             bereich += 1
                             i_von = 3
                             i_bis = i
-                            GlaserControl1.Add(bereich, Daten.Schichtaufbau(i_von, i_bis).Material, Daten.Schichtaufbau(i_von, i_bis).Dichte, Daten.Schichtaufbau(i_von, i_bis).Dicke, Daten.Schichtaufbau(i_von, i_bis).Lambda, Daten.Schichtaufbau(i_von, i_bis).MueMin, Daten.Schichtaufbau(i_von, i_bis).MueMax, Daten.Schichtaufbau(i_von, i_bis).Muster)
+                            GlaserControl1.Add(bereich, a.Schichtaufbau(i_von, i_bis).Material, a.Schichtaufbau(i_von, i_bis).Dichte, a.Schichtaufbau(i_von, i_bis).Dicke, a.Schichtaufbau(i_von, i_bis).Lambda, a.Schichtaufbau(i_von, i_bis).MueMin, a.Schichtaufbau(i_von, i_bis).MueMax, a.Schichtaufbau(i_von, i_bis).Muster)
                         End If
                     Next
-                    GlaserControl1.Prozent = Daten.Prozent(3)
+                    GlaserControl1.Prozent = a.Prozent(3)
                     GlaserControl1.Schichtbereich = "3"
                 Case 4
                     bereich = 0
                     For i = 1 To 15
-                        If Daten.Schichtaufbau(4, i).Material <> "" Then
+                        If a.Schichtaufbau(4, i).Material <> "" Then
                             bereich += 1
                             i_von = 4
                             i_bis = i
-                            GlaserControl1.Add(bereich, Daten.Schichtaufbau(i_von, i_bis).Material, Daten.Schichtaufbau(i_von, i_bis).Dichte, Daten.Schichtaufbau(i_von, i_bis).Dicke, Daten.Schichtaufbau(i_von, i_bis).Lambda, Daten.Schichtaufbau(i_von, i_bis).MueMin, Daten.Schichtaufbau(i_von, i_bis).MueMax, Daten.Schichtaufbau(i_von, i_bis).Muster)
+                            GlaserControl1.Add(bereich, a.Schichtaufbau(i_von, i_bis).Material, a.Schichtaufbau(i_von, i_bis).Dichte, a.Schichtaufbau(i_von, i_bis).Dicke, a.Schichtaufbau(i_von, i_bis).Lambda, a.Schichtaufbau(i_von, i_bis).MueMin, a.Schichtaufbau(i_von, i_bis).MueMax, a.Schichtaufbau(i_von, i_bis).Muster)
                         End If
                     Next
-                    GlaserControl1.Prozent = Daten.Prozent(4)
+                    GlaserControl1.Prozent = a.Prozent(4)
                     GlaserControl1.Schichtbereich = "4"
             End Select
             GlaserControl1.Aktualisieren()
@@ -108,33 +106,33 @@ Partial Public Class Steuerelement
 
     ''' <summary>
     ''' Passes all four areas with every slot, empty ones included, to Class_UWert. The result is
-    ''' written to Daten, the numeric box and the menu entry.
+    ''' written to a, the numeric box and the menu entry.
     ''' </summary>
     Private Sub U_Wert_Aktualisieren()
         Dim RW As New Class_UWert
         ' The box only displays the computed value and cannot be edited.
         Text_UWert.Enabled = False
         RW.Clear()
-        RW.VB_Class_RSI = Daten.RSIWert
-        RW.VB_Class_RSE = Daten.RSEWert
-        RW.VB_Class_Anteil(2) = Daten.Prozent(2)
-        RW.VB_Class_Anteil(3) = Daten.Prozent(3)
-        RW.VB_Class_Anteil(4) = Daten.Prozent(4)
+        RW.VB_Class_RSI = a.RSIWert
+        RW.VB_Class_RSE = a.RSEWert
+        RW.VB_Class_Anteil(2) = a.Prozent(2)
+        RW.VB_Class_Anteil(3) = a.Prozent(3)
+        RW.VB_Class_Anteil(4) = a.Prozent(4)
         For kreuz As Single = 1 To 4
             For spalte As Single = 1 To 15
-                RW.VB_Class_BT_Dicke(kreuz, spalte) = Daten.Schichtaufbau(kreuz, spalte).Dicke
-                RW.VB_Class_BT_Lambda(kreuz, spalte) = Daten.Schichtaufbau(kreuz, spalte).Lambda
+                RW.VB_Class_BT_Dicke(kreuz, spalte) = a.Schichtaufbau(kreuz, spalte).Dicke
+                RW.VB_Class_BT_Lambda(kreuz, spalte) = a.Schichtaufbau(kreuz, spalte).Lambda
             Next
         Next
         RW.UWert_Berechnen()
-        Daten.UWert = RW.VB_UWert
+        a.UWert = RW.VB_UWert
         ' A negative result is shown as 0.
-        If Daten.UWert < 0 Then
-            Daten.UWert = 0
+        If a.UWert < 0 Then
+            a.UWert = 0
         End If
-        Text_UWert.Text = FormatNumber(Daten.UWert, 3)
+        Text_UWert.Text = FormatNumber(a.UWert, 3)
 
-        Text_UWert_Gesamt.Text = "U-Wert: " & FormatNumber(Daten.UWert, 3) & " W/(m²K)"
+        Text_UWert_Gesamt.Text = "U-Wert: " & FormatNumber(a.UWert, 3) & " W/(m²K)"
 
     End Sub
 
@@ -146,20 +144,20 @@ Partial Public Class Steuerelement
         Try
             ' Area 1 takes whatever share the other three leave. For example, 20 %, 10 % and 0 %
             ' give 70 % for area 1.
-            Daten.Prozent(1) = 100 - Daten.Prozent(2) - Daten.Prozent(3) - Daten.Prozent(4)
-            TextBox_Prozent_1.Text = Daten.Prozent(1)
+            a.Prozent(1) = 100 - a.Prozent(2) - a.Prozent(3) - a.Prozent(4)
+            TextBox_Prozent_1.Text = a.Prozent(1)
             ' If the other shares add up to more than 100 %, the box still shows the negative
             ' remainder. The thickness check and U-value update are then skipped.
-            If Daten.Prozent(1) < 0 Then Exit Sub
+            If a.Prozent(1) < 0 Then Exit Sub
             Dim Summe_1 As Single = 0
             Dim Summe_2 As Single = 0
             Dim Summe_3 As Single = 0
             Dim Summe_4 As Single = 0
             For i As Single = 1 To 15
-                Summe_1 += Daten.Schichtaufbau(1, i).Dicke
-                Summe_2 += Daten.Schichtaufbau(2, i).Dicke
-                Summe_3 += Daten.Schichtaufbau(3, i).Dicke
-                Summe_4 += Daten.Schichtaufbau(4, i).Dicke
+                Summe_1 += a.Schichtaufbau(1, i).Dicke
+                Summe_2 += a.Schichtaufbau(2, i).Dicke
+                Summe_3 += a.Schichtaufbau(3, i).Dicke
+                Summe_4 += a.Schichtaufbau(4, i).Dicke
             Next
             ' Rounding to units of 1/10000 lets sums from different areas compare equal despite
             ' Single rounding error. For example, 0.1 + 0.2 and 0.3 may differ in their last bits
@@ -173,9 +171,9 @@ Partial Public Class Steuerelement
             ' Neighbouring areas are compared in the order 1-2, 2-3, 3-4. A pair only has to match
             ' when the later area has a non-zero share. On any mismatch nothing happens: the
             ' U-value keeps its last value and no message is shown.
-            If Summe_1 = Summe_2 Or Daten.Prozent(2) = 0 Then
-                If Summe_2 = Summe_3 Or Daten.Prozent(3) = 0 Then
-                    If Summe_3 = Summe_4 Or Daten.Prozent(4) = 0 Then
+            If Summe_1 = Summe_2 Or a.Prozent(2) = 0 Then
+                If Summe_2 = Summe_3 Or a.Prozent(3) = 0 Then
+                    If Summe_3 = Summe_4 Or a.Prozent(4) = 0 Then
                         U_Wert_Aktualisieren()
                     Else
                     End If
@@ -211,14 +209,14 @@ Partial Public Class Steuerelement
 
         Dim bereich As Single = Me.TabSchichtbereiche.SelectedTab.Index + 1
         For i As Single = 1 To 15
-            Daten.Schichtaufbau(bereich, i).Material = Daten.Schichtaufbau(1, i).Material
-            Daten.Schichtaufbau(bereich, i).Dichte = Daten.Schichtaufbau(1, i).Dichte
-            Daten.Schichtaufbau(bereich, i).Lambda = Daten.Schichtaufbau(1, i).Lambda
-            Daten.Schichtaufbau(bereich, i).CWirk = Daten.Schichtaufbau(1, i).CWirk
-            Daten.Schichtaufbau(bereich, i).Dicke = Daten.Schichtaufbau(1, i).Dicke
-            Daten.Schichtaufbau(bereich, i).Muster = Daten.Schichtaufbau(1, i).Muster
-            Daten.Schichtaufbau(bereich, i).MueMin = Daten.Schichtaufbau(1, i).MueMin
-            Daten.Schichtaufbau(bereich, i).MueMax = Daten.Schichtaufbau(1, i).MueMax
+            a.Schichtaufbau(bereich, i).Material = a.Schichtaufbau(1, i).Material
+            a.Schichtaufbau(bereich, i).Dichte = a.Schichtaufbau(1, i).Dichte
+            a.Schichtaufbau(bereich, i).Lambda = a.Schichtaufbau(1, i).Lambda
+            a.Schichtaufbau(bereich, i).CWirk = a.Schichtaufbau(1, i).CWirk
+            a.Schichtaufbau(bereich, i).Dicke = a.Schichtaufbau(1, i).Dicke
+            a.Schichtaufbau(bereich, i).Muster = a.Schichtaufbau(1, i).Muster
+            a.Schichtaufbau(bereich, i).MueMin = a.Schichtaufbau(1, i).MueMin
+            a.Schichtaufbau(bereich, i).MueMax = a.Schichtaufbau(1, i).MueMax
         Next
         ' Redraws and recalculates so the copied layers take effect at once.
         Alles_Aktualisieren()
@@ -232,14 +230,14 @@ Partial Public Class Steuerelement
 
         Dim bereich As Single = Me.TabSchichtbereiche.SelectedTab.Index + 1
         For i As Single = 1 To 15
-            Daten.Schichtaufbau(bereich, i).Material = Daten.Schichtaufbau(2, i).Material
-            Daten.Schichtaufbau(bereich, i).Dichte = Daten.Schichtaufbau(2, i).Dichte
-            Daten.Schichtaufbau(bereich, i).Lambda = Daten.Schichtaufbau(2, i).Lambda
-            Daten.Schichtaufbau(bereich, i).CWirk = Daten.Schichtaufbau(2, i).CWirk
-            Daten.Schichtaufbau(bereich, i).Dicke = Daten.Schichtaufbau(2, i).Dicke
-            Daten.Schichtaufbau(bereich, i).Muster = Daten.Schichtaufbau(2, i).Muster
-            Daten.Schichtaufbau(bereich, i).MueMin = Daten.Schichtaufbau(2, i).MueMin
-            Daten.Schichtaufbau(bereich, i).MueMax = Daten.Schichtaufbau(2, i).MueMax
+            a.Schichtaufbau(bereich, i).Material = a.Schichtaufbau(2, i).Material
+            a.Schichtaufbau(bereich, i).Dichte = a.Schichtaufbau(2, i).Dichte
+            a.Schichtaufbau(bereich, i).Lambda = a.Schichtaufbau(2, i).Lambda
+            a.Schichtaufbau(bereich, i).CWirk = a.Schichtaufbau(2, i).CWirk
+            a.Schichtaufbau(bereich, i).Dicke = a.Schichtaufbau(2, i).Dicke
+            a.Schichtaufbau(bereich, i).Muster = a.Schichtaufbau(2, i).Muster
+            a.Schichtaufbau(bereich, i).MueMin = a.Schichtaufbau(2, i).MueMin
+            a.Schichtaufbau(bereich, i).MueMax = a.Schichtaufbau(2, i).MueMax
         Next
         Alles_Aktualisieren()
     End Sub
@@ -251,14 +249,14 @@ Partial Public Class Steuerelement
 
         Dim bereich As Single = Me.TabSchichtbereiche.SelectedTab.Index + 1
         For i As Single = 1 To 15
-            Daten.Schichtaufbau(bereich, i).Material = Daten.Schichtaufbau(3, i).Material
-            Daten.Schichtaufbau(bereich, i).Dichte = Daten.Schichtaufbau(3, i).Dichte
-            Daten.Schichtaufbau(bereich, i).Lambda = Daten.Schichtaufbau(3, i).Lambda
-            Daten.Schichtaufbau(bereich, i).CWirk = Daten.Schichtaufbau(3, i).CWirk
-            Daten.Schichtaufbau(bereich, i).Dicke = Daten.Schichtaufbau(3, i).Dicke
-            Daten.Schichtaufbau(bereich, i).Muster = Daten.Schichtaufbau(3, i).Muster
-            Daten.Schichtaufbau(bereich, i).MueMin = Daten.Schichtaufbau(3, i).MueMin
-            Daten.Schichtaufbau(bereich, i).MueMax = Daten.Schichtaufbau(3, i).MueMax
+            a.Schichtaufbau(bereich, i).Material = a.Schichtaufbau(3, i).Material
+            a.Schichtaufbau(bereich, i).Dichte = a.Schichtaufbau(3, i).Dichte
+            a.Schichtaufbau(bereich, i).Lambda = a.Schichtaufbau(3, i).Lambda
+            a.Schichtaufbau(bereich, i).CWirk = a.Schichtaufbau(3, i).CWirk
+            a.Schichtaufbau(bereich, i).Dicke = a.Schichtaufbau(3, i).Dicke
+            a.Schichtaufbau(bereich, i).Muster = a.Schichtaufbau(3, i).Muster
+            a.Schichtaufbau(bereich, i).MueMin = a.Schichtaufbau(3, i).MueMin
+            a.Schichtaufbau(bereich, i).MueMax = a.Schichtaufbau(3, i).MueMax
         Next
         Alles_Aktualisieren()
     End Sub
@@ -270,14 +268,14 @@ Partial Public Class Steuerelement
 
         Dim bereich As Single = Me.TabSchichtbereiche.SelectedTab.Index + 1
         For i As Single = 1 To 15
-            Daten.Schichtaufbau(bereich, i).Material = Daten.Schichtaufbau(4, i).Material
-            Daten.Schichtaufbau(bereich, i).Dichte = Daten.Schichtaufbau(4, i).Dichte
-            Daten.Schichtaufbau(bereich, i).Lambda = Daten.Schichtaufbau(4, i).Lambda
-            Daten.Schichtaufbau(bereich, i).CWirk = Daten.Schichtaufbau(4, i).CWirk
-            Daten.Schichtaufbau(bereich, i).Dicke = Daten.Schichtaufbau(4, i).Dicke
-            Daten.Schichtaufbau(bereich, i).Muster = Daten.Schichtaufbau(4, i).Muster
-            Daten.Schichtaufbau(bereich, i).MueMin = Daten.Schichtaufbau(4, i).MueMin
-            Daten.Schichtaufbau(bereich, i).MueMax = Daten.Schichtaufbau(4, i).MueMax
+            a.Schichtaufbau(bereich, i).Material = a.Schichtaufbau(4, i).Material
+            a.Schichtaufbau(bereich, i).Dichte = a.Schichtaufbau(4, i).Dichte
+            a.Schichtaufbau(bereich, i).Lambda = a.Schichtaufbau(4, i).Lambda
+            a.Schichtaufbau(bereich, i).CWirk = a.Schichtaufbau(4, i).CWirk
+            a.Schichtaufbau(bereich, i).Dicke = a.Schichtaufbau(4, i).Dicke
+            a.Schichtaufbau(bereich, i).Muster = a.Schichtaufbau(4, i).Muster
+            a.Schichtaufbau(bereich, i).MueMin = a.Schichtaufbau(4, i).MueMin
+            a.Schichtaufbau(bereich, i).MueMax = a.Schichtaufbau(4, i).MueMax
         Next
         Alles_Aktualisieren()
     End Sub

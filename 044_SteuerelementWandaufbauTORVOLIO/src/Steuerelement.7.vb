@@ -250,6 +250,33 @@ Partial Public Class Steuerelement
 		End Select
 	End Sub
 
+	''' <summary>Funktion zum Lesen einer Schicht eines Schichtaufbaus.</summary>
+	''' <param name="Wert">Enthält den Wert des zu bestimmenden speicherfähigen Objekts.</param>
+	''' <param name="LaufendeNr">Nummer des Werts: 1 Material, 2 Dichte, 3 Lambda, 4 CWirk, 5 Dicke,
+	''' 6 Muster, 7 MueMin, 8 MueMax; other numbers are ignored.</param>
+	''' <param name="SNr">Schichtbereich 1 bis 4.</param>
+	''' <param name="SchichtNr">Schicht 1 bis 15 des Schichtbereichs.</param>
+	Private Sub Datensatz_Lesen_Bauteilaufbauten_Schichtaufbau(ByVal Wert As String, ByVal LaufendeNr As Single, ByVal SNr As Single, ByVal SchichtNr As Single)
+		Select Case LaufendeNr
+			Case 1
+				a.Schichtaufbau(SNr, SchichtNr).Material = Wert
+			Case 2
+				a.Schichtaufbau(SNr, SchichtNr).Dichte = Wert
+			Case 3
+				a.Schichtaufbau(SNr, SchichtNr).Lambda = Wert
+			Case 4
+				a.Schichtaufbau(SNr, SchichtNr).CWirk = Wert
+			Case 5
+				a.Schichtaufbau(SNr, SchichtNr).Dicke = Wert
+			Case 6
+				a.Schichtaufbau(SNr, SchichtNr).Muster = Wert
+			Case 7
+				a.Schichtaufbau(SNr, SchichtNr).MueMin = Wert
+			Case 8
+				a.Schichtaufbau(SNr, SchichtNr).MueMax = Wert
+		End Select
+	End Sub
+
 	''' <summary>Funktion zum Bauteilaufbau speichern.</summary>
 	''' <remarks>Diese Funktion schreibt einen, mit den globalen Variablen beschriebenen, Bauteilaufbau in eine 
 	''' XML-Datei. Es wird die Methode ohne Rückgabewert nach Abschluß verwendet (Sub). Dem Benutzer wird ein Datei-Dialog zur Verfügung 
@@ -290,6 +317,47 @@ Partial Public Class Steuerelement
 		Else
 			'Es ist kein Pfad vorhanden.
 		End If
+	End Sub
+
+	''' <summary>
+	''' Writes the build-up in a as one element per value, keyed "RB-1-00-0-n-Name" for the
+	''' build-up values and "RB-1-Sb-s-n-Name" for value n of layer s in region b, the keys that
+	''' Datensatz_Bauteilaufbauten_Lesen_Neu reads back. Empty layer slots are not written.
+	''' </summary>
+	Private Sub Bauteilaufbauten_XML_Speichern(ByVal XML As XmlWriter)
+		XML_Schreiben(XML, "RB-1-00-0-1-Bezeichnung", a.Bezeichnung)
+		XML_Schreiben(XML, "RB-1-00-0-3-UWert", CStr(a.UWert))
+		XML_Schreiben(XML, "RB-1-00-0-4-Typ", CStr(a.Typ))
+		XML_Schreiben(XML, "RB-1-00-0-5-RSI", CStr(a.RSIWert))
+		XML_Schreiben(XML, "RB-1-00-0-6-RSE", CStr(a.RSEWert))
+		XML_Schreiben(XML, "RB-1-00-0-7-Prozent", CStr(a.Prozent(2)))
+		XML_Schreiben(XML, "RB-1-00-0-8-Prozent", CStr(a.Prozent(3)))
+		XML_Schreiben(XML, "RB-1-00-0-9-Prozent", CStr(a.Prozent(4)))
+		XML_Schreiben(XML, "RB-1-00-0-11-Dunst_Temp_Innen", CStr(a.Klima.Dunst_Temp_Innen))
+		XML_Schreiben(XML, "RB-1-00-0-12-Dunst_Temp_Aussen", CStr(a.Klima.Dunst_Temp_Aussen))
+		XML_Schreiben(XML, "RB-1-00-0-13-Dunst_Feucht_Innen", CStr(a.Klima.Dunst_Feucht_Innen))
+		XML_Schreiben(XML, "RB-1-00-0-14-Dunst_Feucht_Aussen", CStr(a.Klima.Dunst_Feucht_Aussen))
+		XML_Schreiben(XML, "RB-1-00-0-15-Dunst_Dauer", CStr(a.Klima.Dunst_Dauer))
+		XML_Schreiben(XML, "RB-1-00-0-16-Tau_Temp_Innen", CStr(a.Klima.Tau_Temp_Innen))
+		XML_Schreiben(XML, "RB-1-00-0-17-Tau_Temp_Aussen", CStr(a.Klima.Tau_Temp_Aussen))
+		XML_Schreiben(XML, "RB-1-00-0-18-Tau_Feucht_Innen", CStr(a.Klima.Tau_Feucht_Innen))
+		XML_Schreiben(XML, "RB-1-00-0-19-Tau_Feucht_Aussen", CStr(a.Klima.Tau_Feucht_Aussen))
+		XML_Schreiben(XML, "RB-1-00-0-20-Tau_Dauer", CStr(a.Klima.Tau_Dauer))
+		For b As Integer = 1 To 4
+			For s As Integer = 1 To 15
+				If a.Schichtaufbau(b, s).Material <> "" Then
+					Dim k As String = "RB-1-S" & b & "-" & s & "-"
+					XML_Schreiben(XML, k & "1-Material", a.Schichtaufbau(b, s).Material)
+					XML_Schreiben(XML, k & "2-Dichte", CStr(a.Schichtaufbau(b, s).Dichte))
+					XML_Schreiben(XML, k & "3-Lambda", CStr(a.Schichtaufbau(b, s).Lambda))
+					XML_Schreiben(XML, k & "4-CWirk", CStr(a.Schichtaufbau(b, s).CWirk))
+					XML_Schreiben(XML, k & "5-Dicke", CStr(a.Schichtaufbau(b, s).Dicke))
+					XML_Schreiben(XML, k & "6-Muster", CStr(a.Schichtaufbau(b, s).Muster))
+					XML_Schreiben(XML, k & "7-MueMin", CStr(a.Schichtaufbau(b, s).MueMin))
+					XML_Schreiben(XML, k & "8-MueMax", CStr(a.Schichtaufbau(b, s).MueMax))
+				End If
+			Next
+		Next
 	End Sub
 
 	''' <summary>Unterfunktion schreibt einen Knoten in die XML-Datei.</summary>

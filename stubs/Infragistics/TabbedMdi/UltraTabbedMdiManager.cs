@@ -1,0 +1,93 @@
+// Stand-in for Infragistics.Win.UltraWinTabbedMdi: shows the MDI children of a form as tabs (a WinForms TabControl strip
+// above the MDI client area); choosing a tab activates the child, children are maximized while it is enabled.
+using System;
+using System.ComponentModel;
+using System.Windows.Forms;
+
+namespace Infragistics.Win.UltraWinTabbedMdi
+{
+    public class TabGroupSettings
+    {
+        public int MaxTabWidth { get; set; }
+    }
+
+    public class TabSettings
+    {
+        public Appearance TabAppearance { get; set; } = new Appearance();
+    }
+
+    public class UltraTabbedMdiManager : Component, ISupportInitialize
+    {
+        public void BeginInit() { }
+        public void EndInit() { Update(); }
+
+        private Form mdiParent;
+        private bool enabled = true;
+        private TabControl strip;
+        private bool syncing;
+
+        public UltraTabbedMdiManager() { }
+        public UltraTabbedMdiManager(IContainer container) { container?.Add(this); }
+
+        public TabGroupSettings TabGroupSettings { get; } = new TabGroupSettings();
+        public TabSettings TabSettings { get; } = new TabSettings();
+        public UIElementBorderStyle SplitterBorderStyle { get; set; }
+        public int SplitterWidth { get; set; }
+        public bool UseAppStyling { get; set; }
+
+        public Form MdiParent
+        {
+            get { return mdiParent; }
+            set
+            {
+                if (mdiParent == value) return;
+                if (mdiParent != null) mdiParent.MdiChildActivate -= OnChildActivate;
+                mdiParent = value;
+                if (mdiParent != null) mdiParent.MdiChildActivate += OnChildActivate;
+                Update();
+            }
+        }
+
+        public bool Enabled
+        {
+            get { return enabled; }
+            set { if (enabled != value) { enabled = value; Update(); } }
+        }
+
+        private void OnChildActivate(object sender, EventArgs e) { Update(); }
+
+        private void Update()
+        {
+            if (mdiParent == null || mdiParent.IsDisposed || syncing) return;
+            if (!enabled)
+            {
+                if (strip != null) strip.Visible = false;
+                return;
+            }
+            if (strip == null)
+            {
+                strip = new TabControl { Dock = DockStyle.Top, Height = 22 };
+                strip.SelectedIndexChanged += (s, e) =>
+                {
+                    if (!syncing && strip.SelectedTab?.Tag is Form child && !child.IsDisposed) child.Activate();
+                };
+                mdiParent.Controls.Add(strip);
+            }
+            syncing = true;
+            try
+            {
+                strip.TabPages.Clear();
+                foreach (Form child in mdiParent.MdiChildren)
+                {
+                    if (!child.Visible) continue;
+                    var page = new TabPage(child.Text) { Tag = child };
+                    strip.TabPages.Add(page);
+                    if (ReferenceEquals(child, mdiParent.ActiveMdiChild)) strip.SelectedTab = page;
+                    if (child.WindowState != FormWindowState.Maximized) child.WindowState = FormWindowState.Maximized;
+                }
+                strip.Visible = strip.TabPages.Count > 0;
+            }
+            finally { syncing = false; }
+        }
+    }
+}

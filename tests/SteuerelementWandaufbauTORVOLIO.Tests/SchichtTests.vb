@@ -1,0 +1,54 @@
+Imports System.Drawing
+Imports System.Globalization
+Imports System.Threading
+Imports System.Windows.Forms
+Imports Steuerelement_Wandaufbau_TORVOLIO
+Imports Xunit
+
+' Shows the wall layer control in a form: run under an X display (xvfb-run).
+Public Class SchichtTests
+
+    Private Shared Function Feld(ByVal s As Control, ByVal name As String) As Object
+        Return s.Controls.Find(name, True)(0)
+    End Function
+
+    <Fact>
+    Public Sub LayerIsAddedEditedAndRemovedThroughTheButtons()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        Using f As New Form With {.Size = New Size(1100, 800)}
+            Dim s As New Steuerelement With {.Dock = DockStyle.Fill}
+            f.Controls.Add(s)
+            f.Show()
+            s.Werte_sind_geladen()
+
+            ' Insert: the material selection opens, its values go into the selected slot.
+            Feld(s, "Button_1_1").PerformClick()
+            Feld(s, "TextBox_Schichtauswahl_Bezeichnung").Text = "Beton"
+            Feld(s, "TextBox_Schichtauswahl_Dichte").Text = "2400"
+            Feld(s, "TextBox_Schichtauswahl_Lambda").Text = "2.1"
+            Feld(s, "TextBox_Schichtauswahl_C").Text = "1"
+            Feld(s, "TextBox_Schichtauswahl_Dicke").Text = "0.2"
+            Feld(s, "TextBox_Schichtauswahl_MueMin").Text = "70"
+            Feld(s, "TextBox_Schichtauswahl_MueMax").Text = "150"
+            Feld(s, "TextBox_Schichtauswahl_Schraffur").Text = "20"
+            Feld(s, "Button_Schicht_einfuegen").PerformClick()
+            Assert.Equal("Beton", s.Schicht_Material(1, 1))
+            Assert.Equal(1 / (0.13 + 0.04 + 0.2 / 2.1), s.UWert, 2)
+
+            ' Edit: the box shows the layer of the selected row; OK writes the change back.
+            Feld(s, "Schichtentabelle_Schichtbereich_1").Row = 0
+            Feld(s, "Button_1_2").PerformClick()
+            Assert.Equal("Beton", Feld(s, "TextBox_Schicht_Bezeichnung").Text)
+            Feld(s, "TextBox_Schicht_Dicke").Value = 0.3D
+            Feld(s, "Button_Schicht_OK").PerformClick()
+            Assert.Equal(0.3F, s.Schicht_Dicke(1, 1))
+            Assert.Equal(1 / (0.13 + 0.04 + 0.3 / 2.1), s.UWert, 2)
+
+            ' Remove: the slot is empty again.
+            Feld(s, "Button_1_3").PerformClick()
+            Assert.True(String.IsNullOrEmpty(s.Schicht_Material(1, 1)))
+            Assert.Equal(0.0F, s.Schicht_Dicke(1, 1))
+        End Using
+    End Sub
+
+End Class
