@@ -11,5 +11,10 @@ namespace Torvolio.CyMath
     /// Gets the bounding box of the object.
     /// </summary>
     BBox3 GetBBox();
+
+    /// <summary>
+    /// Copies the values of the source, an object of the same kind, into this object.
+    /// </summary>
+    void CopyValuesFrom(IGeo3D source);
   }
 }

@@ -57,6 +57,15 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
+    /// Matrix of the twelve values in index order (see this[int]): x axis, y axis, z axis, origin.
+    /// </summary>
+    public Matrix34(double x0, double x1, double x2, double y0, double y1, double y2,
+      double z0, double z1, double z2, double o0, double o1, double o2)
+      : this(new Vector3(x0, x1, x2), new Vector3(y0, y1, y2), new Vector3(z0, z1, z2), new Vector3(o0, o1, o2))
+    {
+    }
+
+    /// <summary>
     /// Local frame of p1-p2 (see FromTwoPoints), or its inverse when inverse is set.
     /// </summary>
     public Matrix34(Vector3 p1, Vector3 p2, bool inverse)

@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 
 namespace Torvolio.CyMath
 {
@@ -130,13 +131,23 @@ namespace Torvolio.CyMath
       return Math.Abs(a - b) < tolerance;
     }
 
+    /// <summary>
+    /// True when width and height are near equal.
+    /// </summary>
+    public static bool NearEqual(SizeF a, SizeF b)
+    {
+      return NearEqual(a.Width, b.Width) && NearEqual(a.Height, b.Height);
+    }
+
     public static double Abs(double value) { return Math.Abs(value); }
     public static int Abs(int value) { return Math.Abs(value); }
     public static double Min(double a, double b) { return Math.Min(a, b); }
     public static int Min(int a, int b) { return Math.Min(a, b); }
+    public static float Min(float a, float b) { return Math.Min(a, b); }
     public static double Min(double a, double b, double c) { return Math.Min(a, Math.Min(b, c)); }
     public static double Max(double a, double b) { return Math.Max(a, b); }
     public static int Max(int a, int b) { return Math.Max(a, b); }
+    public static float Max(float a, float b) { return Math.Max(a, b); }
     public static double Max(double a, double b, double c) { return Math.Max(a, Math.Max(b, c)); }
 
     #endregion // Comparisons

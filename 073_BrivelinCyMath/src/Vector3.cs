@@ -12,7 +12,7 @@ namespace Torvolio.CyMath
   /// change them in place.
   /// </summary>
   [Serializable]
-  public class Vector3 : ICloneable, ISerializable, ICopyable<Vector3>, IComparer<Vector3>
+  public class Vector3 : IGeo3D, ICloneable, ISerializable, ICopyable<Vector3>, IComparer<Vector3>
   {
     #region FIELDS
 
@@ -191,6 +191,22 @@ namespace Torvolio.CyMath
       this.x = source.x;
       this.y = source.y;
       this.z = source.z;
+    }
+
+    /// <summary>
+    /// Copies the coordinates of the source, which is a point.
+    /// </summary>
+    public void CopyValuesFrom(IGeo3D source)
+    {
+      this.CopyValuesFrom((Vector3)source);
+    }
+
+    /// <summary>
+    /// The box of the point alone.
+    /// </summary>
+    public Torvolio.CyMath.Geo3D.BBox3 GetBBox()
+    {
+      return new Torvolio.CyMath.Geo3D.BBox3(this, this);
     }
 
     public virtual void GetObjectData(SerializationInfo info, StreamingContext context)

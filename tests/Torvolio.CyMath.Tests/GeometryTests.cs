@@ -93,6 +93,18 @@ namespace Torvolio.CyMath.Tests
     }
 
     [Fact]
+    public void OutlineIsAppendedFromItsStartIndexRoundToTheStart()
+    {
+      Vector3List square = Poly3.CreateShapeRectangular(2, 2).Points;
+      Vector3List joined = new Vector3List();
+      joined.AddRange(square, 2);
+      Assert.Equal(4, joined.Count);
+      Assert.Same(square[2], joined[0]);
+      Assert.Same(square[1], joined[3]);
+      Assert.Equal(3, joined.IndexOf(new Vector3(square[1]), true));
+    }
+
+    [Fact]
     public void MatrixTimesInverseIsIdentity()
     {
       Matrix4 m = Matrix4.RotationX(0.3) * Matrix4.Scaling(2, 3, 4) * Matrix4.Translation(1, -2, 5);

@@ -2,8 +2,8 @@ namespace Lighting
 {
 	using System;
 
-	using Torvolio.MeltaBex.Public;
-	using Torvolio.MeltaBex;
+	using Torvolio.CyVisu.Public;
+	using Torvolio.CyVisu;
 	using SceneFactories;
 
 	/// <summary>

@@ -2,8 +2,8 @@ namespace Lighting
 {
 	using System;
 
-	using Torvolio.MeltaBex;
-	using Torvolio.MeltaBex.Public;
+	using Torvolio.CyVisu;
+	using Torvolio.CyVisu.Public;
 
 
 	/// <summary>

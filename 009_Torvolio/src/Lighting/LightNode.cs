@@ -3,9 +3,9 @@ namespace Lighting
 	using System;
 
 	using Torvolio.CyMath;
-	using Torvolio.MeltaBex;
-	using Torvolio.MeltaBex.Geometry;
-	using Torvolio.MeltaBex.Public;
+	using Torvolio.CyVisu;
+	using Torvolio.CyVisu.Geometry;
+	using Torvolio.CyVisu.Public;
 
 	/// <summary>
 	/// A base light object.

@@ -7,9 +7,10 @@ namespace Materials
 	using System.Net;
 
 	using Torvolio.PrilaZo;
-	using Torvolio.MeltaBex;
-	using Torvolio.MeltaBex.Public;
+	using Torvolio.CyVisu;
+	using Torvolio.CyVisu.Public;
 	using Torvolio.PrilaZo.IO;
+	using ResourceHelper = Torvolio.CyVisu.ResourceHelper;
 
 	/// <summary>
 	/// A texture loader which loads GDI+ bitmaps

@@ -6,10 +6,11 @@ namespace Materials
 	using System.Drawing;
 
 	using Torvolio.PrilaZo;
-	using Torvolio.MeltaBex;
-	using Torvolio.MeltaBex.Public;
+	using Torvolio.CyVisu;
+	using Torvolio.CyVisu.Public;
 
 	using Torvolio.PrilaZo.IO;
+	using ResourceHelper = Torvolio.CyVisu.ResourceHelper;
 
 	/// <summary>
 	/// A texture writer which writes GDI+ bitmaps

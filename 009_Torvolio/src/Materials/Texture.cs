@@ -5,8 +5,8 @@ namespace Materials
 	using System.Drawing.Imaging;
 
 	using Torvolio.PrilaZo;
-	using Torvolio.MeltaBex;
-	using Torvolio.MeltaBex.Public;
+	using Torvolio.CyVisu;
+	using Torvolio.CyVisu.Public;
 
 	/// <summary>
 	/// The base texture object. All GDI+ formats are internally stored as this object.

@@ -2,7 +2,7 @@ namespace Materials
 {
 	using System;
 
-	using Torvolio.MeltaBex.Public;
+	using Torvolio.CyVisu.Public;
 
 	/// <summary>
 	/// Default texture factory.

@@ -4,10 +4,11 @@ using System.Collections.Generic;
 namespace Torvolio.CyMath.Collections
 {
   /// <summary>
-  /// Collection of numbers. Add returns the index of the new item.
+  /// Collection of numbers held as DoubleObject items (read as list[i].Value). Add returns the
+  /// index of the new item.
   /// </summary>
   [Serializable]
-  public class DoubleCollection : List<double>
+  public class DoubleCollection : List<DoubleObject>
   {
     public DoubleCollection()
     {
@@ -16,9 +17,9 @@ namespace Torvolio.CyMath.Collections
     /// <summary>
     /// Appends the value and returns its index.
     /// </summary>
-    public new int Add(double value)
+    public int Add(double value)
     {
-      base.Add(value);
+      base.Add(new DoubleObject(value));
       return this.Count - 1;
     }
   }

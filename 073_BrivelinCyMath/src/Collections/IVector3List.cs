@@ -1,14 +1,10 @@
-using System.Collections.Generic;
-
 namespace Torvolio.CyMath.Collections
 {
   /// <summary>
   /// Editable list of 3D points (snap point lists of the scene nodes).
   /// </summary>
-  public interface IVector3List : IEnumerable<Vector3>
+  public interface IVector3List : IVector3Collection
   {
-    int Count { get; }
-
     Vector3 this[int index] { get; set; }
 
     /// <summary>

@@ -73,6 +73,25 @@ namespace Torvolio.CyMath.Collections
     }
 
     /// <summary>
+    /// The polygon of the largest area (the first of equal ones), null for an empty list.
+    /// </summary>
+    public Poly3Ex GetLargestPoly()
+    {
+      Poly3Ex largest = null;
+      double largestArea = 0.0;
+      foreach (Poly3Ex p in this)
+      {
+        double area = p.Area;
+        if (largest == null || area > largestArea)
+        {
+          largest = p;
+          largestArea = area;
+        }
+      }
+      return largest;
+    }
+
+    /// <summary>
     /// Bounding box of all polygons.
     /// </summary>
     public BBox3 GetBBox()

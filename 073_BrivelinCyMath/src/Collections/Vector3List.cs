@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
 
@@ -43,6 +44,31 @@ namespace Torvolio.CyMath.Collections
     {
       base.Add(point);
       return this.Count - 1;
+    }
+
+    /// <summary>
+    /// Index of the first point equal to the given one (near equal when nearEqual is set), -1
+    /// when there is none.
+    /// </summary>
+    public int IndexOf(Vector3 point, bool nearEqual)
+    {
+      for (int i = 0; i < this.Count; i++)
+      {
+        if (nearEqual ? this[i].NearEqual(point) : this[i] == point)
+          return i;
+      }
+      return -1;
+    }
+
+    /// <summary>
+    /// Appends all points of source as a closed outline read from startIndex: source[startIndex]
+    /// up to the last point, then source[0] up to source[startIndex - 1].
+    /// </summary>
+    public void AddRange(Vector3List source, int startIndex)
+    {
+      int count = source.Count;
+      for (int i = 0; i < count; i++)
+        this.Add(source[(startIndex + i) % count]);
     }
 
     /// <summary>
@@ -184,6 +210,55 @@ namespace Torvolio.CyMath.Collections
         v.Translate(dx, dy, dz);
     }
 
+    /// <summary>
+    /// Enumerator over the points; like the list's own, it fails once the list has changed.
+    /// </summary>
+    public new IVector3Enumerator GetEnumerator()
+    {
+      return new Enumerator(this);
+    }
+
     #endregion // METHODS
+
+    #region Enumerator
+
+    sealed class Enumerator : IVector3Enumerator, IEnumerator<Vector3>
+    {
+      readonly List<Vector3> list;
+      List<Vector3>.Enumerator inner;
+
+      internal Enumerator(List<Vector3> list)
+      {
+        this.list = list;
+        this.inner = list.GetEnumerator();
+      }
+
+      public Vector3 Current
+      {
+        get { return inner.Current; }
+      }
+
+      object IEnumerator.Current
+      {
+        get { return inner.Current; }
+      }
+
+      public bool MoveNext()
+      {
+        return inner.MoveNext();
+      }
+
+      public void Reset()
+      {
+        inner = list.GetEnumerator();
+      }
+
+      public void Dispose()
+      {
+        inner.Dispose();
+      }
+    }
+
+    #endregion // Enumerator
   }
 }

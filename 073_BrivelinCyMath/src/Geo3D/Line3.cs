@@ -140,6 +140,11 @@ namespace Torvolio.CyMath.Geo3D
       source.CopyValuesTo(this);
     }
 
+    public void CopyValuesFrom(IGeo3D source)
+    {
+      this.CopyValuesFrom((Line3)source);
+    }
+
     public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
     {
       info.AddValue("p1", p1);
@@ -323,6 +328,15 @@ namespace Torvolio.CyMath.Geo3D
     public bool NearEqual(Line3 line, double tolerance)
     {
       return p1.NearEqual(line.p1, tolerance) && p2.NearEqual(line.p2, tolerance);
+    }
+
+    /// <summary>
+    /// True when the lines have near equal end points; with ignoreDirection also when they run
+    /// the other way (p1 on the other's p2 and p2 on its p1).
+    /// </summary>
+    public bool NearEqual(Line3 line, bool ignoreDirection)
+    {
+      return NearEqual(line) || (ignoreDirection && p1.NearEqual(line.p2) && p2.NearEqual(line.p1));
     }
 
     /// <summary>

@@ -39,5 +39,27 @@ namespace Torvolio.CyMath.Geo3D
     {
       get { return points.Count > 0 ? points[points.Count - 1] : null; }
     }
+
+    /// <summary>
+    /// Copies the values of the source, which is a Poly3.
+    /// </summary>
+    public void CopyValuesFrom(IGeo3D source)
+    {
+      this.CopyValuesFrom((Poly3)source);
+    }
+
+    /// <summary>
+    /// True when some point of this polygon is also a point of the other (near equal when
+    /// compareNearEqual is set).
+    /// </summary>
+    public bool AnyPointsEqual(Poly3 poly, bool compareNearEqual)
+    {
+      foreach (Vector3 p in this.points)
+      {
+        if (poly.IsPointOfPoly(p, compareNearEqual))
+          return true;
+      }
+      return false;
+    }
   }
 }

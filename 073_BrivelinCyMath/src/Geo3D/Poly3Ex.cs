@@ -193,6 +193,11 @@ namespace Torvolio.CyMath.Geo3D
       source.CopyValuesTo(this);
     }
 
+    public void CopyValuesFrom(IGeo3D source)
+    {
+      this.CopyValuesFrom((Poly3Ex)source);
+    }
+
     public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
     {
       info.AddValue("contours", contours);

@@ -122,6 +122,11 @@ namespace Torvolio.CyMath.Geo3D
       source.CopyValuesTo(this);
     }
 
+    public void CopyValuesFrom(IGeo3D source)
+    {
+      this.CopyValuesFrom((Rect3)source);
+    }
+
     public Vector3 GetCenter()
     {
       return Vector3.MidPoint(leftBottom, rightTop);

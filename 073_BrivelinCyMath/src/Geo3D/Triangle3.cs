@@ -105,6 +105,11 @@ namespace Torvolio.CyMath.Geo3D
       source.CopyValuesTo(this);
     }
 
+    public void CopyValuesFrom(IGeo3D source)
+    {
+      this.CopyValuesFrom((Triangle3)source);
+    }
+
     public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
     {
       info.AddValue("p1", p1);

@@ -9,10 +9,10 @@ using Torvolio.PrilaZo.Win32;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 
-using Torvolio.MeltaBex;
-using Torvolio.MeltaBex.Public;
-using Torvolio.MeltaBex.Geometry;
-using Torvolio.MeltaBex.Collections;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.Geometry;
+using Torvolio.CyVisu.Collections;
 
 namespace App.Rendering
 {

@@ -1,4 +1,4 @@
-using Torvolio.MeltaBex.Public;
+using Torvolio.CyVisu.Public;
 using System;
 
 namespace App.Rendering {
@@ -84,7 +84,7 @@ namespace App.Rendering {
         /// <summary>
         /// Only r, g and b are sent; alpha is dropped.
         /// </summary>
-        private void SetUniform(int program, string name, Torvolio.MeltaBex.Color4 color) {
+        private void SetUniform(int program, string name, Torvolio.CyVisu.Color4 color) {
             Tao.OpenGl.Gl.glUniform3f(Tao.OpenGl.Gl.glGetUniformLocation(program, name), (float)color.r, (float)color.g, (float)color.b);
         }
 

@@ -15,7 +15,7 @@ namespace App.Rendering
     /// Position-only transform. ftransform gives the same result as the fixed-function pipeline, so
     /// depth from this pass matches other passes that use ftransform or no shader.
     /// </summary>
-    private static string _vertIntensity =
+    private static string fixedColorVertexSource =
     "void main()                   \n" +
     "{                             \n" +
     "  gl_Position = ftransform(); \n" +
@@ -25,7 +25,7 @@ namespace App.Rendering
     /// Position through ftransform plus texture coordinate 0 transformed by texture matrix 0.
     /// Scaling or offsets set on that matrix therefore reach the fragment shader.
     /// </summary>
-    private static string _texIntensity =
+    private static string shadowTexturedVertexSource =
     "void main()                                                 \n" +
     "{                                                           \n" +
     "  gl_Position    = ftransform();                            \n" +
@@ -39,7 +39,7 @@ namespace App.Rendering
     /// keeps that direction right when w is not 1. Texture coordinate 0 is passed through texture
     /// matrix 0, so texture transforms set there still apply.
     /// </summary>
-    private static string _vertDirLighted =
+    private static string directionalVertexSource =
     "// Interpolated values passed to the fragment shader:        \n" +
     "varying vec3 normal;  // Current fragment normal.            \n" +
     "varying vec3 eye_dir; // Points towards the eye position.    \n" +
@@ -69,7 +69,7 @@ namespace App.Rendering
     /// correct for model-view matrices with a non-unit w. ftransform reproduces the fixed-function
     /// transform, so depth values match passes drawn without a shader.
     /// </summary>
-    private static string _vertDirShadowed =
+    private static string shadowDirectionalVertexSource =
     "// Interpolated values passed to the fragment shader:                  \n" +
     "varying vec3 normal;     // Current fragment normal.                   \n" +
     "varying vec3 eye_dir;    // Points towards the eye position.           \n" +
@@ -104,7 +104,7 @@ namespace App.Rendering
     /// normal. The fragment shader normalises the outputs again, because interpolating unit vectors
     /// shortens them.
     /// </summary>
-    private static string _vertDirBumpLighted =
+    private static string normalDirectionalVertexSource =
     "// Interpolated values passed to the fragment shader:        \n" +
     "varying vec3 eye_dir;    // Points towards the eye position. \n" +
     "varying vec3 lt_dir_obj; // Light direction in object space. \n" +
@@ -147,11 +147,11 @@ namespace App.Rendering
     /// <summary>
     /// Normal-mapped directional lighting with a shadow coordinate. projShadow recomputes
     /// gl_ModelViewMatrix * gl_Vertex, which is the same eye-space position held in position.
-    /// Texture matrix 2 needs the same eye-to-shadow-map transform as in _vertDirShadowed. The
+    /// Texture matrix 2 needs the same eye-to-shadow-map transform as in shadowDirectionalVertexSource. The
     /// shadow coordinate stays in eye space, while eye_dir and lt_dir_obj are rewritten as t, b, n
     /// coordinates.
     /// </summary>
-    private static string _vertDirBumpShadowed =
+    private static string shadowNormalDirectionalVertexSource =
     "// Interpolated values passed to the fragment shader:                  \n" +
     "varying vec3 eye_dir;    // Points towards the eye position.           \n" +
     "varying vec3 lt_dir_obj; // Light direction in object space.           \n" +
@@ -201,7 +201,7 @@ namespace App.Rendering
     /// pixel. That keeps lighting correct inside large triangles near the light. The normal is left
     /// unnormalised here and normalised per fragment.
     /// </summary>
-    private static string _vertPointLighted =
+    private static string pointVertexSource =
     "// Interpolated values passed to the fragment shader:       \n" +
     "varying vec3 normal;     // Current fragment normal.        \n" +
     "varying vec4 position;   // Current fragment position.      \n" +
@@ -226,7 +226,7 @@ namespace App.Rendering
     /// the light, in the same units the cube depth pass stored. position is passed as a full vec4,
     /// so the fragment shader can divide by w and compute the light direction per pixel.
     /// </summary>
-    private static string _vertPointShadowed =
+    private static string shadowPointVertexSource =
     "// Interpolated values passed to the fragment shader:                  \n" +
     "varying vec3 normal;     // Current fragment normal.                   \n" +
     "varying vec4 position;   // Current fragment position.                 \n" +
@@ -256,7 +256,7 @@ namespace App.Rendering
     /// values. For example, halfway between vertices 1 and 9 units from the light, lt_dist reads 5
     /// even if the true distance is smaller. pos3 divides by w before either use.
     /// </summary>
-    private static string _vertPointBumpLighted =
+    private static string normalPointVertexSource =
     "// Light source parameters:                                   \n" +
     "uniform vec3 lt_pos;  // Position of the light source.        \n" +
     "                                                              \n" +
@@ -313,7 +313,7 @@ namespace App.Rendering
     /// lt_pos must be in eye space. Texture matrix 2 must put the light at the origin, matching the
     /// cube depth pass.
     /// </summary>
-    private static string _vertPointBumpShadowed =
+    private static string shadowNormalPointVertexSource =
     "// Light source parameters:                                            \n" +
     "uniform vec3 lt_pos;  // Position of the light source.                 \n" +
     "                                                                       \n" +
@@ -367,11 +367,11 @@ namespace App.Rendering
     "}                                                                      \n";
 
     /// <summary>
-    /// Spot lighting vertex stage, with the same outputs as _vertPointLighted. The fragment shader
+    /// Spot lighting vertex stage, with the same outputs as pointVertexSource. The fragment shader
     /// computes direction, distance and the cone test per pixel from the eye-space position and
     /// normal. lt_pos and beam_dir must therefore be eye-space values.
     /// </summary>
-    private static string _vertSpotLighted =
+    private static string spotVertexSource =
     "// Interpolated values passed to the fragment shader:        \n" +
     "varying vec3 normal;   // Current fragment normal.           \n" +
     "varying vec4 position; // Current fragment position.         \n" +
@@ -390,12 +390,12 @@ namespace App.Rendering
     "}                                                            \n";
 
     /// <summary>
-    /// Same outputs as _vertPointShadowed, used with a 2D shadow map. Here projShadow feeds
+    /// Same outputs as shadowPointVertexSource, used with a 2D shadow map. Here projShadow feeds
     /// shadow2DProj, so texture matrix 2 must carry the light's projection plus the scale and
     /// offset into 0..1. Position and normal are passed in eye space. lt_pos and beam_dir in the
     /// fragment shader must therefore be given in eye space as well.
     /// </summary>
-    private static string _vertSpotShadowed =
+    private static string shadowSpotVertexSource =
     "// Interpolated values passed to the fragment shader:                  \n" +
     "varying vec3 normal;     // Current fragment normal.                   \n" +
     "varying vec4 position;   // Current fragment position.                 \n" +
@@ -421,10 +421,10 @@ namespace App.Rendering
     /// Normal-mapped spot lighting. beam_dir goes through the same t, b, n projection as the light
     /// direction, and both are normalised. The cone test can then use a plain dot product in the
     /// fragment shader, whatever length beam_dir had. lt_pos and beam_dir must be given in eye
-    /// space. The beam must use the same sign convention as _fragSpotLighted, where dot(L,
+    /// space. The beam must use the same sign convention as spotFragmentSource, where dot(L,
     /// beam_dir) is compared against a_min and a_max.
     /// </summary>
-    private static string _vertSpotBumpLighted =
+    private static string normalSpotVertexSource =
     "// Light source parameters:                                  \n" +
     "uniform vec3 lt_pos;     // Position of the light source.    \n" +
     "uniform vec3 beam_dir;   // Light source direction.          \n" +
@@ -482,12 +482,12 @@ namespace App.Rendering
     "}                                                            \n";
 
     /// <summary>
-    /// Normal-mapped spot lighting with a 2D shadow coordinate. It combines _vertSpotBumpLighted
-    /// with the shadow transform of _vertSpotShadowed. beam_dir and the light direction are both
+    /// Normal-mapped spot lighting with a 2D shadow coordinate. It combines normalSpotVertexSource
+    /// with the shadow transform of shadowSpotVertexSource. beam_dir and the light direction are both
     /// expressed along t, b and n, so the fragment shader's cone test compares vectors in one
     /// frame. Texture matrix 2 must map eye space into the light's 0..1 shadow-map space.
     /// </summary>
-    private static string _vertSpotBumpShadowed =
+    private static string shadowNormalSpotVertexSource =
     "// Light source parameters:                                            \n" +
     "uniform vec3 lt_pos;     // Position of the light source.              \n" +
     "uniform vec3 beam_dir;   // Light source direction.                    \n" +
@@ -549,10 +549,10 @@ namespace App.Rendering
     "}                                                                      \n";
 
     /// <summary>
-    /// Same work as _texIntensity: ftransform for position and texture coordinate 0 passed through
+    /// Same work as shadowTexturedVertexSource: ftransform for position and texture coordinate 0 passed through
     /// texture matrix 0.
     /// </summary>
-    private static string _vertTextured =
+    private static string texturedVertexSource =
     "void main ()                                                \n" +
     "{                                                           \n" +
     "  gl_Position    = ftransform ();                           \n" +
@@ -568,7 +568,7 @@ namespace App.Rendering
     /// its exact unnormalised offsets. The fragment shader subtracts those offsets from eyeDir and
     /// normalises there, because normalising per vertex and interpolating would bend the rays.
     /// </summary>
-    private static string _vertSkybox =
+    private static string skyVertexSource =
     "varying vec3 rayDirX;                                       \n" +
     "varying vec3 rayDirY;                                       \n" +
     "uniform vec3 eyeDir;                                        \n" +
@@ -588,12 +588,12 @@ namespace App.Rendering
     "}                                                           \n";
 
     /// <summary>
-    /// Position-only pass feeding _fragPosition. The eye-space position is what gets encoded, so
+    /// Position-only pass feeding plainFragmentSource. The eye-space position is what gets encoded, so
     /// the model-view matrix must place the light at the origin. gl_Position is built from
     /// gl_ModelViewProjectionMatrix rather than ftransform. It is not guaranteed to match
     /// fixed-function depth bit for bit.
     /// </summary>
-    private static string _vertPosition =
+    private static string plainVertexSource =
     "varying vec4 position;                                    \n" +
     "void main ()                                              \n" +
     "{                                                         \n" +
@@ -602,10 +602,10 @@ namespace App.Rendering
     "}                                                         \n";
 
     /// <summary>
-    /// Same as _vertPosition, but it also forwards texture coordinate 0 through texture matrix 0.
-    /// _fragTexPosition needs that coordinate to apply the same alpha cut-out as the visible pass.
+    /// Same as plainVertexSource, but it also forwards texture coordinate 0 through texture matrix 0.
+    /// texturedFragmentSource2 needs that coordinate to apply the same alpha cut-out as the visible pass.
     /// </summary>
-    private static string _vertTexPosition =
+    private static string texturedVertexSource2 =
     "varying vec4 position;                                       \n" +
     "void main ()                                                 \n" +
     "{                                                            \n" +
@@ -614,7 +614,7 @@ namespace App.Rendering
     "  gl_TexCoord[0] = gl_TextureMatrix[0] * gl_MultiTexCoord0;  \n" +
     "}                                                            \n";
 
-    private static string _vertShadow =
+    private static string shadowFragmentSource =
     "void main()                               \n" +
     "{                                         \n" +
     "}                                         \n";
@@ -626,7 +626,7 @@ namespace App.Rendering
     /// <summary>
     /// Writes fixedColor with alpha 1 for every fragment, ignoring lighting and textures.
     /// </summary>
-    private static string _fragIntensity =
+    private static string fixedColorFragmentSource =
     "uniform vec3 fixedColor;                \n" +
     "void main()                             \n" +
     "{                                       \n" +
@@ -639,7 +639,7 @@ namespace App.Rendering
     /// 0.5, ambient 1, lt_color 1 and emissive 0.1 give 0.6 per channel. emissive_color is added
     /// after the multiply, so it shows even when lt_color is black.
     /// </summary>
-    private static string _fragTextured =
+    private static string texturedFragmentSource =
     "uniform vec3      lt_color;                           \n" +
     "uniform vec3      emissive_color;                     \n" +
     "uniform vec3      ambient_color;                      \n" +
@@ -659,9 +659,9 @@ namespace App.Rendering
     /// Unlit textured output for cut-out surfaces. Texels with alpha above 0.5 are discarded, so
     /// only texels at or below 0.5 are drawn. For drawn texels the colour is lt_color * texture rgb
     /// * ambient_color + emissive_color. Alpha is always written as 1, so drawn texels are fully
-    /// opaque. The cube depth pass in _fragTexPosition uses the same 0.5 test.
+    /// opaque. The cube depth pass in texturedFragmentSource2 uses the same 0.5 test.
     /// </summary>
-    private static string _fragTransTexture =
+    private static string alphaTexturedFragmentSource =
     "uniform vec3      lt_color;                           \n" +
     "uniform vec3      emissive_color;                     \n" +
     "uniform vec3      ambient_color;                      \n" +
@@ -687,7 +687,7 @@ namespace App.Rendering
     /// alpha 1 halves diffuse and writes alpha 0.5. min(1.0, ...) caps alpha at 1 for transparency
     /// above 1.
     /// </summary>
-    private static string _fragDirLighted =
+    private static string directionalFragmentSource =
     "// Interpolated values from the vertex shader:                                  \n" +
     "varying vec3 normal;              // Current fragment normal.                   \n" +
     "varying vec3 eye_dir;             // Points towards the eye position.           \n" +
@@ -744,7 +744,7 @@ namespace App.Rendering
     /// sampler2DShadow results to be defined. sh scales both diffuse and specular, so shadowed
     /// areas receive neither. Alpha does not depend on the shadow.
     /// </summary>
-    private static string _fragDirShadowed =
+    private static string shadowDirectionalFragmentSource =
     "// Interpolated values from the vertex shader:                                       \n" +
     "varying vec3 normal;              // Current fragment normal.                        \n" +
     "varying vec3 eye_dir;             // Points towards the eye position.                \n" +
@@ -810,7 +810,7 @@ namespace App.Rendering
     /// texel whose blue is above 0.5 gives the flat normal (0, 0, 1). L and V arrive as t, b, n
     /// coordinates, so no further transform is needed.
     /// </summary>
-    private static string _fragDirBumpLighted =
+    private static string normalDirectionalFragmentSource =
     "// Interpolated values from the vertex shader:                                     \n" +
     "varying vec3 eye_dir;             // Points towards the eye position.              \n" +
     "varying vec3 lt_dir_obj;          // Light direction in object space.              \n" +
@@ -873,10 +873,10 @@ namespace App.Rendering
     /// normal-map normal in t, b, n coordinates. The shadow lookup instead uses projShadow, which
     /// the vertex shader derived from the eye-space position. The normal map therefore changes
     /// shading but not which texels count as shadowed. The five comparison results are averaged
-    /// with the 0.20 factor. The offsets are added before the divide by q, as in _fragDirShadowed.
+    /// with the 0.20 factor. The offsets are added before the divide by q, as in shadowDirectionalFragmentSource.
     /// sh multiplies both diffuse and specular.
     /// </summary>
-    private static string _fragDirBumpShadowed =
+    private static string shadowNormalDirectionalFragmentSource =
     "// Interpolated values from the vertex shader:                                           \n" +
     "varying vec3 eye_dir;             // Points towards the eye position.                    \n" +
     "varying vec3 lt_dir_obj;          // Light direction in object space.                    \n" +
@@ -952,7 +952,7 @@ namespace App.Rendering
     /// the light adds nothing. Otherwise c = 1/sum. Example: c_att 1, l_att 0.1, q_att 0.01 at
     /// distance 10 gives 3, so c is about 0.333. Diffuse and specular are both scaled by c.
     /// </summary>
-    private static string _fragPointLighted =
+    private static string pointFragmentSource =
     "// Interpolated values from the vertex shader:                                           \n" +
     "varying vec3 normal;   // Current fragment normal.                                       \n" +
     "varying vec4 position; // Current fragment position.                                     \n" +
@@ -1024,13 +1024,13 @@ namespace App.Rendering
     /// its length (held in the variable bias) is this fragment's distance from the light. That
     /// length is only comparable with the stored value if texture matrix 2 maps into the space the
     /// depth pass measured in, with the light at the origin. The stored texel is decoded with
-    /// weights 1/65536, 1/256 and 1 for red, green and blue, which reverses _fragPosition, and then
+    /// weights 1/65536, 1/256 and 1 for red, green and blue, which reverses plainFragmentSource, and then
     /// scaled back to a distance by zFar. sh is 1 only when the stored distance is strictly greater
     /// than the fragment's own. An equal distance counts as shadowed. With a single lookup the
     /// result is either 0 or 1, so shadow edges are hard. Both sh and the attenuation c scale the
     /// diffuse and the specular terms.
     /// </summary>
-    private static string _fragPointShadowed =
+    private static string shadowPointFragmentSource =
     "// Interpolated values from the vertex shader:                                           \n" +
     "varying vec3 normal;   // Current fragment normal.                                       \n" +
     "varying vec4 position; // Current fragment position.                                     \n" +
@@ -1113,11 +1113,11 @@ namespace App.Rendering
     /// <summary>
     /// Normal-mapped point lighting. N comes from the normal map with gain on x and y, while L and
     /// V come interpolated from the vertex shader in the same t, b, n frame. Distance attenuation
-    /// uses the interpolated lt_dist with the same rule as _fragPointLighted. When c_att + d·l_att
+    /// uses the interpolated lt_dist with the same rule as pointFragmentSource. When c_att + d·l_att
     /// + d²·q_att is below 0.005, the light contributes nothing, which also avoids dividing by
     /// zero. Otherwise c is its reciprocal.
     /// </summary>
-    private static string _fragPointBumpLighted =
+    private static string normalPointFragmentSource =
     "// Interpolated values from the vertex shader:                                      \n" +
     "varying vec3  eye_dir;            // Points towards the eye position.               \n" +
     "varying vec3  lt_dir_obj;         // Light direction in object space.               \n" +
@@ -1187,15 +1187,15 @@ namespace App.Rendering
     "}                                                                                   \n";
 
     /// <summary>
-    /// Combines the normal-mapped point lighting of _fragPointBumpLighted with the cube shadow test
-    /// of _fragPointShadowed. Attenuation uses lt_dist, which the vertex shader computes per vertex
+    /// Combines the normal-mapped point lighting of normalPointFragmentSource with the cube shadow test
+    /// of shadowPointFragmentSource. Attenuation uses lt_dist, which the vertex shader computes per vertex
     /// and which is interpolated linearly across the triangle. The shadow comparison instead uses
     /// length(shDir), computed per fragment from projShadow. The decoding weights and zFar must
-    /// match what _fragPosition wrote. Equal stored and measured distances count as shadowed. When
+    /// match what plainFragmentSource wrote. Equal stored and measured distances count as shadowed. When
     /// c is 0, or no stored distance lies beyond the fragment, only black is added apart from
     /// alpha.
     /// </summary>
-    private static string _fragPointBumpShadowed =
+    private static string shadowNormalPointFragmentSource =
     "// Interpolated values from the vertex shader:                                          \n" +
     "varying vec3  eye_dir;            // Points towards the eye position.                   \n" +
     "varying vec3  lt_dir_obj;         // Light direction in object space.                   \n" +
@@ -1285,7 +1285,7 @@ namespace App.Rendering
     /// example, spotDot halfway between the two gives 0.5. Attenuation follows the same 0.005
     /// cut-off and reciprocal as the point-light shaders.
     /// </summary>
-    private static string _fragSpotLighted =
+    private static string spotFragmentSource =
     "// Interpolated values from the vertex shader:                                           \n" +
     "varying vec3 normal;   // Current fragment normal.                                       \n" +
     "varying vec4 position; // Current fragment position.                                     \n" +
@@ -1368,7 +1368,7 @@ namespace App.Rendering
     /// together. The ±pcfBias offsets are added before the projective divide, so their
     /// texture-space size is pcfBias / projShadow.q.
     /// </summary>
-    private static string _fragSpotShadowed =
+    private static string shadowSpotFragmentSource =
     "// Interpolated values from the vertex shader:                                                \n" +
     "varying vec3  normal;     // Current fragment normal.                                         \n" +
     "varying vec4  position;   // Current fragment position.                                       \n" +
@@ -1463,7 +1463,7 @@ namespace App.Rendering
     /// 1 at or above a_min. For example, a_max 0.8, a_min 0.9 and spotDot 0.85 give t 0.5 and co
     /// 0.5. Diffuse and specular both carry c and co.
     /// </summary>
-    private static string _fragSpotBumpLighted =
+    private static string fallbackShaderSource =
     "// Interpolated values from the vertex shader:                                      \n" +
     "varying vec3  eye_dir;            // Points towards the eye position.               \n" +
     "varying vec3  lt_dir_obj;         // Light direction in object space.               \n" +
@@ -1545,10 +1545,10 @@ namespace App.Rendering
     /// as t, b, n coordinates from the vertex shader. The colour texture is sampled before the
     /// branch, outside any non-uniform control flow. Only the shadow-map lookups are conditional,
     /// and they run only where co exceeds 0.005. The averaged shadow factor is folded into co, so
-    /// the diffuse and specular lines need no separate shadow term. Unlike _fragSpotShadowed, the
+    /// the diffuse and specular lines need no separate shadow term. Unlike shadowSpotFragmentSource, the
     /// light position never reaches this shader. Distance comes only from the interpolated lt_dist.
     /// </summary>
-    private static string _fragSpotBumpShadowed =
+    private static string shadowNormalSpotFragmentSource =
     "// Interpolated values from the vertex shader:                                                \n" +
     "varying vec3  eye_dir;      // Points towards the eye position.                               \n" +
     "varying vec3  lt_dir_obj;   // Light direction in object space.                               \n" +
@@ -1647,7 +1647,7 @@ namespace App.Rendering
     /// Within eps0 of a pole the division is skipped, u keeps the tiny radius, and it ends near 0
     /// or near 1. The final clamps hold the lookup inside 0..xmax by 0..ymax of the texture.
     /// </summary>
-    private static string _fragSkyTexture =
+    private static string skyFragmentSource =
     "varying vec3 rayDirX;                                     \n" +
     "varying vec3 rayDirY;                                     \n" +
     "uniform vec3 eyeDir;                                      \n" +
@@ -1678,7 +1678,7 @@ namespace App.Rendering
     /// 0.5, which is 30 degrees above the horizon, sits halfway between highColor and topColor.
     /// Alpha is always 1.
     /// </summary>
-    private static string _fragSkybox =
+    private static string gradientFragmentSource =
     "varying vec3 rayDirX;                                        \n" +
     "varying vec3 rayDirY;                                        \n" +
     "uniform vec3 eyeDir;                                         \n" +
@@ -1716,7 +1716,7 @@ namespace App.Rendering
     /// distance of exactly zFar gives fract(1.0) = 0 in every channel and reads back as zero, and
     /// larger distances wrap the same way. Alpha is always written as 1.
     /// </summary>
-    private static string _fragPosition =
+    private static string plainFragmentSource =
     "varying vec4  position;                               \n" +
     "uniform float zFar;                                   \n" +
     "void main()                                           \n" +
@@ -1732,13 +1732,13 @@ namespace App.Rendering
 
     /// <summary>
     /// Cube-map depth pass for textured geometry, using the same distance encoding as
-    /// _fragPosition. Texels with alpha above 0.5 are discarded before anything is written. This is
-    /// the same test _fragTransTexture uses, so cut-out areas leave no entry in the shadow map and
+    /// plainFragmentSource. Texels with alpha above 0.5 are discarded before anything is written. This is
+    /// the same test alphaTexturedFragmentSource uses, so cut-out areas leave no entry in the shadow map and
     /// light passes through them. The two thresholds have to stay equal, or shadows stop matching
-    /// the visible cut-outs. The encoding steps must also stay identical to _fragPosition, because
+    /// the visible cut-outs. The encoding steps must also stay identical to plainFragmentSource, because
     /// both feed the same decoder in the point-light shaders.
     /// </summary>
-    private static string _fragTexPosition =
+    private static string texturedFragmentSource2 =
     "varying vec4      position;                           \n" +
     "uniform float     zFar;                               \n" +
     "uniform sampler2D tex;                                \n" +

@@ -9,11 +9,11 @@ using Tao.OpenGl;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Win32;
-using Torvolio.MeltaBex;
-using Torvolio.MeltaBex.Collections;
-using Torvolio.MeltaBex.Public;
-using Torvolio.MeltaBex.Renderer;
-using Torvolio.MeltaBex.Windows;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.Renderer;
+using Torvolio.CyVisu.Windows;
 
 namespace App.Rendering
 {

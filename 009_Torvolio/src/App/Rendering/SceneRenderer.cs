@@ -1,9 +1,9 @@
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Torvolio.MeltaBex;
-using Torvolio.MeltaBex.Collections;
-using Torvolio.MeltaBex.Public;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Public;
 using System;
 using System.Drawing;
 
@@ -1159,17 +1159,17 @@ namespace App.Rendering
 
                     // found a triangle, get its vertices in 3D and in 2D (viewport coords) space
                     int t1 = 0, t2 = 0, t3 = 0;
-                    var p1 = new Vector3();
-                    var p2 = new Vector3();
-                    var p3 = new Vector3();
+                    var fp1 = new Vector3();
+                    var fp2 = new Vector3();
+                    var fp3 = new Vector3();
                     result.NodeHit.DisplayList.GetFace(result.FaceHit, ref t1, ref t2, ref t3);
-                    result.NodeHit.DisplayList.GetVertex(t1, p1);
-                    result.NodeHit.DisplayList.GetVertex(t2, p2);
-                    result.NodeHit.DisplayList.GetVertex(t3, p3);
-                    p1.Transform(result.NodeHit.WorldTransform.Matrix);
-                    p2.Transform(result.NodeHit.WorldTransform.Matrix);
-                    p3.Transform(result.NodeHit.WorldTransform.Matrix);
-                    result.PlaneHit = new Plane(p1, p2, p3);
+                    result.NodeHit.DisplayList.GetVertex(t1, fp1);
+                    result.NodeHit.DisplayList.GetVertex(t2, fp2);
+                    result.NodeHit.DisplayList.GetVertex(t3, fp3);
+                    fp1.Transform(result.NodeHit.WorldTransform.Matrix);
+                    fp2.Transform(result.NodeHit.WorldTransform.Matrix);
+                    fp3.Transform(result.NodeHit.WorldTransform.Matrix);
+                    result.PlaneHit = new Plane(fp1, fp2, fp3);
                 }
 
                 return result.hit;

@@ -2,7 +2,6 @@ using System;
 using System.Runtime.InteropServices;
 using System.Drawing;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Private;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 
@@ -465,7 +464,7 @@ namespace Torvolio.Preview
 	/// Each value is a separate bit, so states combine by OR. For example, the left button with
 	/// Shift held is 1 | 8 = 9.
 	/// </summary>
-	public enum MouseEventFlags : int
+	public enum CyVisuMouseEventsFlags : int
 	{
 		LeftButton = 1,
 		RightButton = 2,

@@ -127,6 +127,16 @@ namespace Torvolio.PrilaZo {
 		}
 
 		/// <summary>
+		/// Logs an exception with default <see cref="LoggingType.ExceptionCaught"/> log type.
+		/// </summary>
+		/// <param name="sender">Sender of information.</param>
+		/// <param name="method">Origin of message.</param>
+		/// <param name="exception">Instance of exception.</param>
+		public static void Log(object sender, string method, Exception exception) {
+			Log(sender, method, exception, LoggingType.ExceptionCaught);
+		}
+
+		/// <summary>
 		/// Logs an exception.
 		/// </summary>
 		/// <param name="sender">Sender of information.</param>

@@ -22,6 +22,11 @@ namespace Torvolio.PrilaZo {
 			get { return items.Find(item => item.ID == id); }
 		}
 
+		/// <summary>Gets the description with the localized name passed (as a unit menu shows it), or null.</summary>
+		public UnitDescription this[string localizedName] {
+			get { return items.Find(item => item.LocalizedName == localizedName); }
+		}
+
 		public void Add(UnitDescription description) {
 			items.Add(description);
 		}

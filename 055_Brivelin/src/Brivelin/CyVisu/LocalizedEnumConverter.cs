@@ -1,9 +1,9 @@
 using System;
 using System.Resources;
 
-using Brivelin.PrilaZo.Globalization;
+using Torvolio.PrilaZo.Globalization;
 
-namespace Brivelin.CyVisu
+namespace Torvolio.CyVisu
 {
 	/// <summary>
 	/// My own LocalizedEnumConverter, an enum converter that uses a resource manager

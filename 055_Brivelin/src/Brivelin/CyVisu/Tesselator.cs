@@ -3,13 +3,13 @@ using System.Runtime.InteropServices;
 using System.Runtime.ExceptionServices;
 using System.Security;
 using Tao.OpenGl;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
 
-namespace Brivelin.CyVisu
+namespace Torvolio.CyVisu
 {
     public sealed class Tesselator
     {
@@ -37,7 +37,7 @@ namespace Brivelin.CyVisu
         /// </remarks>
         /// <param name="ThePoly">The Poly to tesselate.</param>
         /// <returns>A list of triangles which build up the Poly.</returns>
-		public static VertexTriangle3List Tesselate(Brivelin.CyMath.Geo3D.VertexPoly3Ex ThePoly)
+		public static VertexTriangle3List Tesselate(Torvolio.CyMath.Geo3D.VertexPoly3Ex ThePoly)
         {
             if (ThePoly == null) { throw new BaseArgumentNullException("ThePoly"); }
     		
@@ -55,7 +55,7 @@ namespace Brivelin.CyVisu
 		/// </summary>
 		/// <param name="ThePoly">The Poly to tesselate.</param>
 		/// <returns>A list of triangles which build up the Poly.</returns>
-		public static VertexTriangle3List Tesselate(Brivelin.CyMath.Geo3D.VertexPoly3 ThePoly)
+		public static VertexTriangle3List Tesselate(Torvolio.CyMath.Geo3D.VertexPoly3 ThePoly)
         {
             if (ThePoly == null) { throw new BaseArgumentNullException("ThePoly"); }
             
@@ -63,7 +63,7 @@ namespace Brivelin.CyVisu
     		
     		// The single outline is wrapped as a one-contour polygon so all overloads share the
     		// same tesselation path.
-    		Brivelin.CyMath.Geo3D.VertexPoly3Ex aPoly = new Brivelin.CyMath.Geo3D.VertexPoly3Ex();
+    		Torvolio.CyMath.Geo3D.VertexPoly3Ex aPoly = new Torvolio.CyMath.Geo3D.VertexPoly3Ex();
 			aPoly.AddContour(ThePoly);
 			
 			GluTesselation aTesselator = new GluTesselation();
@@ -78,7 +78,7 @@ namespace Brivelin.CyVisu
 		/// </remarks>
 		/// <param name="ThePoly">The Poly to tesselate.</param>
 		/// <returns>A list of triangles which build up the Poly.</returns>
-		public static Triangle3List Tesselate(Brivelin.CyMath.Geo3D.Poly3Ex ThePoly)
+		public static Triangle3List Tesselate(Torvolio.CyMath.Geo3D.Poly3Ex ThePoly)
 		{
 			// Data that makes the tesselator fail returns an empty list instead of crashing.
             try
@@ -170,15 +170,15 @@ namespace Brivelin.CyVisu
         /// </summary>
         /// <param name="ThePoly">The Poly to tesselate.</param>
         /// <returns>A list of triangles which build up the Poly.</returns>
-		public static Triangle3List Tesselate(Brivelin.CyMath.Geo3D.Poly3 ThePoly)
+		public static Triangle3List Tesselate(Torvolio.CyMath.Geo3D.Poly3 ThePoly)
         {
             if (ThePoly == null) { throw new BaseArgumentNullException("ThePoly"); }
 
             if (ThePoly.PointCount < 3) { return new Triangle3List(); }
 
             Vertex3 aPreVertex = null;
-            Brivelin.CyMath.Geo3D.VertexPoly3Ex aPoly = new Brivelin.CyMath.Geo3D.VertexPoly3Ex();
-            Brivelin.CyMath.Geo3D.VertexPoly3 aVertexPoly = new Brivelin.CyMath.Geo3D.VertexPoly3();
+            Torvolio.CyMath.Geo3D.VertexPoly3Ex aPoly = new Torvolio.CyMath.Geo3D.VertexPoly3Ex();
+            Torvolio.CyMath.Geo3D.VertexPoly3 aVertexPoly = new Torvolio.CyMath.Geo3D.VertexPoly3();
 
             foreach (Vector3 aVector in ThePoly.Points)
             {
@@ -231,14 +231,14 @@ namespace Brivelin.CyVisu
         /// </remarks>
         /// <param name="ThePoly">The Poly to tesselate.</param>
         /// <returns>A list of triangles which build up the Poly.</returns>
-        public static Triangle2List Tesselate(Brivelin.CyMath.Geo2D.Poly2Ex ThePoly)
+        public static Triangle2List Tesselate(Torvolio.CyMath.Geo2D.Poly2Ex ThePoly)
         {
             if (ThePoly == null) { throw new BaseArgumentNullException("ThePoly"); }
 
             if (ThePoly.ContourCount == 0 || ThePoly.Contours[0].PointCount < 3) { return new Triangle2List(); }
 
             VertexPoly3Ex aPoly = new VertexPoly3Ex();
-            foreach (Brivelin.CyMath.Geo2D.Poly2 aContour in ThePoly.Contours)
+            foreach (Torvolio.CyMath.Geo2D.Poly2 aContour in ThePoly.Contours)
             {
                 VertexPoly3 aVertexPoly = new VertexPoly3();
                 foreach (Vector2 aVector in aContour.Points)
@@ -270,7 +270,7 @@ namespace Brivelin.CyVisu
         /// </summary>
         /// <param name="ThePoly">The Poly to tesselate.</param>
         /// <returns>A list of triangles which build up the Poly.</returns>
-        public static Triangle2List Tesselate(Brivelin.CyMath.Geo2D.Poly2 ThePoly)
+        public static Triangle2List Tesselate(Torvolio.CyMath.Geo2D.Poly2 ThePoly)
         {
             if (ThePoly == null) { throw new BaseArgumentNullException("ThePoly"); }
 
@@ -309,15 +309,12 @@ namespace Brivelin.CyVisu
         	internal delegate void VertexCallback([In] IntPtr vertex_data);
 
         	// Prototypes, not declared in Tao meaning that we must define in our class.
-        	[DllImport("glu32.dll", EntryPoint = "gluTessCallback")]
-        	private static extern void TessCallback([In] Glu.GLUtesselator TheTesselator, int TheWhich, [In] CombineCallback TheCallback);
+        	private static void TessCallback(Glu.GLUtesselator TheTesselator, int TheWhich, CombineCallback TheCallback) { Glu.gluTessCallback(TheTesselator, TheWhich, TheCallback); }
         	/// <summary>
-        	/// The same GLU entry point is imported twice so each delegate type marshals as its own
-        	/// native function pointer; the callback signature gluTessCallback expects depends on
-        	/// which callback slot is set.
+        	/// One overload per delegate type; the callback signature gluTessCallback expects depends
+        	/// on which callback slot is set.
         	/// </summary>
-        	[DllImport("glu32.dll", EntryPoint = "gluTessCallback")]
-        	private static extern void TessCallback([In] Glu.GLUtesselator TheTesselator, int TheWhich, [In] VertexCallback TheCallback);
+        	private static void TessCallback(Glu.GLUtesselator TheTesselator, int TheWhich, VertexCallback TheCallback) { Glu.gluTessCallback(TheTesselator, TheWhich, TheCallback); }
 
         	// Members.
 			private static CombineCallback combineCallback;
@@ -343,7 +340,7 @@ namespace Brivelin.CyVisu
 			}
 
         	// Methods.
-			internal VertexTriangle3List Tesselate(Brivelin.CyMath.Geo3D.VertexPoly3Ex ThePoly)
+			internal VertexTriangle3List Tesselate(Torvolio.CyMath.Geo3D.VertexPoly3Ex ThePoly)
         	{
         		vertices.Clear();
 

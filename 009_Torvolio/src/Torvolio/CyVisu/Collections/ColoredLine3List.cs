@@ -10,7 +10,7 @@ namespace Torvolio.CyVisu.Collections
 	/// Implemets a collection of Torvolio.CyVisu.Public.ColoredLine3 class.
 	/// </summary>
 	[Serializable]
-	public class ColoredLine3List : IColoredLine3List
+	public class ColoredLine3List : IColoredLine3List, IList, ICloneable
 	{
 		#region Construction
 
@@ -197,7 +197,7 @@ namespace Torvolio.CyVisu.Collections
 		/// ColoredLine3List class
 		/// </summary>
 		[Serializable]
-		private sealed class ColoredLine3ListEnumerator : IColoredLine3Enumerator
+		private sealed class ColoredLine3ListEnumerator : IColoredLine3Enumerator, IEnumerator
 		{
 			readonly Data _data;
 			int _version;

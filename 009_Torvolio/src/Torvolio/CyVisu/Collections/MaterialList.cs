@@ -10,7 +10,7 @@ namespace Torvolio.CyVisu.Collections
 	/// </summary>
 	/// <threadsafety static="true" instance="false"/>
 	[Serializable]
-	public class MaterialList : IMaterialList
+	public class MaterialList : IMaterialList, IList, ICloneable
 	{
 		/// <summary>
 		/// Represents the underlying data of a list instance, shared among

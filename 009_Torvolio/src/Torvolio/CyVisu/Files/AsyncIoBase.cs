@@ -4,7 +4,6 @@ using Torvolio.PrilaZo.Threading;
 using Torvolio.CyMath;
 
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Rendering;
 
 namespace Torvolio.CyVisu.Files
 {

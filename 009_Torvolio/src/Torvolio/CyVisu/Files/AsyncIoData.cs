@@ -7,7 +7,6 @@ using Torvolio.CyMath;
 
 using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Rendering;
 
 namespace Torvolio.CyVisu.Files
 {

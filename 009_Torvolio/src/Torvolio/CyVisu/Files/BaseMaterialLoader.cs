@@ -10,7 +10,6 @@ using Torvolio.PrilaZo.Globalization;
 using Torvolio.CyMath;
 
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Rendering;
 
 namespace Torvolio.CyVisu.Files
 {

@@ -11,7 +11,6 @@ using Torvolio.PrilaZo.IO;
 using Torvolio.CyMath;
 
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Rendering;
 
 namespace Torvolio.CyVisu.Files
 {

@@ -344,7 +344,7 @@ namespace Torvolio.CyVisu.Files
                 {
                     if(!((ChunkedFile)inFile).Read(inStream))
                     {
-                        throw new CyUtilException();
+                        throw new BaseException(string.Empty);
                     }
                     data.versionHigh = (byte)inFile.Header.VersionHigh;
                     data.versionLow = (byte)inFile.Header.VersionLow;
@@ -352,7 +352,7 @@ namespace Torvolio.CyVisu.Files
                     foreach(FileChunk chunk in ((ChunkedFile)inFile).Chunks)
                     {
                         Data.Step();
-                        FireStatusTick(ThreadBaseState.Run);
+                        FireStatusTick(ThreadBaseState.Running);
 
                         // The header chunk must come before any geometry, light, material or
                         // texture chunk. Before it, the arrays are null, and the access throws and
@@ -361,7 +361,7 @@ namespace Torvolio.CyVisu.Files
                         {
                             if(!readHeaderChunk(chunk, data))
                             {
-                                throw new CyUtilException();//failed to read header
+                                throw new BaseException(string.Empty);//failed to read header
                             }
                         }
                         else if(chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_GEODATA)
@@ -371,7 +371,7 @@ namespace Torvolio.CyVisu.Files
                             data.objects[data.objectCount].obj = CygFile.DecodeGeometryNode(chunk, out data.objects[data.objectCount].objID, out data.objects[data.objectCount].parentID, out data.objects[data.objectCount].nameID, out data.objects[data.objectCount].matID, false);
                             if(data.objects[data.objectCount].obj == null)
                             {
-                                throw new CyUtilException();
+                                throw new BaseException(string.Empty);
                             }
                             data.objectCount++;
                         }
@@ -380,7 +380,7 @@ namespace Torvolio.CyVisu.Files
                             data.lights[data.lightCount].obj = CygFile.DecodeLightChunk(chunk, out data.lights[data.lightCount].objID, out data.lights[data.lightCount].nameID, out data.lights[data.lightCount].parentID, false);
                             if(data.lights[data.lightCount].obj == null)
                             {
-                                throw new CyUtilException();
+                                throw new BaseException(string.Empty);
                             }
                             data.lightCount++;
                         }
@@ -390,7 +390,7 @@ namespace Torvolio.CyVisu.Files
                             data.materials[data.materialCount].mat = CygFile.DecodeMaterialChunk(chunk, out data.materials[data.materialCount].matID, out data.materials[data.materialCount].texID, out data.materials[data.materialCount].nrmID, out data.materials[data.materialCount].nameID, false, out hasTransparency);
                             if(data.materials[data.materialCount].mat == null)
                             {
-                                throw new CyUtilException();
+                                throw new BaseException(string.Empty);
                             }
                             data.materialCount++;
                         }
@@ -440,7 +440,7 @@ namespace Torvolio.CyVisu.Files
                 for(int i = 0; i < data.materialCount; i++)
                 {
                     Data.Step();
-                    FireStatusTick(ThreadBaseState.Run);
+                    FireStatusTick(ThreadBaseState.Running);
                     // A texture GUID with no matching decoded texture leaves the material without
                     // a base texture.
                     if(data.materials[i].texID != Guid.Empty)
@@ -483,7 +483,7 @@ namespace Torvolio.CyVisu.Files
                 Data.StepOverall();
                 for(int i = 0; i < data.objectCount; i++)
                 {
-                    FireStatusTick(ThreadBaseState.Run);
+                    FireStatusTick(ThreadBaseState.Running);
                     ISceneNode s = data.objects[i].obj;
                     Guid parentID = data.objects[i].parentID;
 
@@ -574,7 +574,7 @@ namespace Torvolio.CyVisu.Files
                 Data.StepOverall();
                 for(int i = 0; i < data.lightCount; i++)
                 {
-                    FireStatusTick(ThreadBaseState.Run);
+                    FireStatusTick(ThreadBaseState.Running);
                     ISceneNode s = data.lights[i].obj;
                     Guid parentID = data.lights[i].parentID;
 
@@ -656,7 +656,7 @@ namespace Torvolio.CyVisu.Files
                 {
                     // Every object has a parent, which can only happen with a cycle. This is
                     // treated as a corrupt file.
-                    throw new CyUtilException();
+                    throw new BaseException(string.Empty);
                 }
                 // root.Count > 1 indicates a group node
                 if(nRoots == 1)

@@ -15,7 +15,7 @@ namespace Torvolio.CyVisu.Geometry
 	///  triangles with counterclockwise ordered vertices.
 	/// </summary>
 	[Serializable]
-	public class GeometryNode : SceneNode, IGeometryNode
+	public class GeometryNode : SceneNode, IGeometryNode, IDisplayList
 	{
 		/// <summary>
 		///  This event is invoked while the face indices are validated against the

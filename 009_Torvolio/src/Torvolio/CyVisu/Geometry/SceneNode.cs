@@ -50,7 +50,7 @@ namespace Torvolio.CyVisu.Geometry
 			}
 			set
 			{
-				CyUtil.Globalization.Dictionary.SetEntry(_nameGUID, value);
+				Torvolio.PrilaZo.Globalization.Dictionary.SetEntry(_nameGUID, value);
 			}
 		}
 
@@ -80,7 +80,7 @@ namespace Torvolio.CyVisu.Geometry
 					return;
 
 				if (this == value)
-					throw new CyUtil.BaseArgumentException("ISceneNode: Self assignment is not allowed!!!");
+					throw new Torvolio.PrilaZo.BaseArgumentException("ISceneNode: Self assignment is not allowed!!!");
 
 				// Special case: Moving the entire scenegraph into the inner one
 				if (_parent == null && value != null)
@@ -545,14 +545,14 @@ namespace Torvolio.CyVisu.Geometry
 			}
 		}
 
-		private CyUtil.IO.FileChunkList _nonVisualChunks;
+		private Torvolio.PrilaZo.IO.FileChunkList _nonVisualChunks;
 
-		public virtual CyUtil.IO.IFileChunkList NonVisualChunks
+		public virtual Torvolio.PrilaZo.IO.IFileChunkList NonVisualChunks
 		{
 			get 
 			{
 				if (_nonVisualChunks == null)
-					_nonVisualChunks = new CyUtil.IO.FileChunkList();
+					_nonVisualChunks = new Torvolio.PrilaZo.IO.FileChunkList();
 
 				return _nonVisualChunks;
 			}
@@ -694,7 +694,7 @@ namespace Torvolio.CyVisu.Geometry
 		public virtual void CopyFrom(Public.ISceneNode sourceNode, bool cloneMaterials, bool cloneTextures)
 		{
 			if (sourceNode == null)
-				throw new CyUtil.BaseArgumentNullException("sourceNode");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("sourceNode");
 
 			Name = sourceNode.Name;
 
@@ -760,7 +760,7 @@ namespace Torvolio.CyVisu.Geometry
 			// the source.
 			_ghostOffset = sourceNode.GhostOffset.Clone() as CyMath.Vector3;
 
-			CyUtil.IO.FileChunkList nvList = sourceNode.NonVisualChunks as CyUtil.IO.FileChunkList;
+			Torvolio.PrilaZo.IO.FileChunkList nvList = sourceNode.NonVisualChunks as Torvolio.PrilaZo.IO.FileChunkList;
 			if (nvList != null)
 				_nonVisualChunks = nvList.Copy();
 			else
@@ -770,7 +770,7 @@ namespace Torvolio.CyVisu.Geometry
 		public virtual void CopyTo(Public.ISceneNode targetNode, bool cloneMaterials, bool cloneTextures)
 		{
 			if (targetNode == null)
-				throw new CyUtil.BaseArgumentNullException("targetNode");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("targetNode");
 
 			targetNode.CopyFrom(this, cloneMaterials, cloneTextures);
 		}
@@ -778,7 +778,7 @@ namespace Torvolio.CyVisu.Geometry
 		public virtual Public.ISceneNode GetChild(int index)
 		{
 			if (index < 0 || index >= _children.Count)
-				throw new CyUtil.BaseArgumentOutOfRangeException("index");
+				throw new Torvolio.PrilaZo.BaseArgumentOutOfRangeException("index");
 
 			return _children[index];
 		}
@@ -786,7 +786,7 @@ namespace Torvolio.CyVisu.Geometry
 		public virtual int AddChild(Public.ISceneNode node)
 		{
 			if (node == null)
-				throw new CyUtil.BaseArgumentNullException("node");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("node");
 
 			// Adding a node that is already a child returns its existing index without adding it
 			// twice.
@@ -805,7 +805,7 @@ namespace Torvolio.CyVisu.Geometry
 		public virtual void RemoveChild(Public.ISceneNode node)
 		{
 			if (node == null)
-				throw new CyUtil.BaseArgumentNullException("node");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("node");
 
 			int index = FindChild(node);
 			if (index < 0)
@@ -849,7 +849,7 @@ namespace Torvolio.CyVisu.Geometry
 		public virtual int FindChild(Public.ISceneNode node)
 		{
 			if (node == null)
-				throw new CyUtil.BaseArgumentNullException("node");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("node");
 
 			return _children.IndexOf(node);
 		}
@@ -1081,7 +1081,7 @@ namespace Torvolio.CyVisu.Geometry
 		{
 			aSharp = bSharp = cSharp = true;
 
-			throw new CyUtil.BaseNotImplementedException("This class has no geometry to test!");
+			throw new Torvolio.PrilaZo.BaseNotImplementedException("This class has no geometry to test!");
 		}
 
 		public virtual void HardTranslate(Vector3 trans)
@@ -1764,7 +1764,7 @@ namespace Torvolio.CyVisu.Geometry
 		public virtual void ExtractLights(Collections.ISceneNodeList outLights)
 		{
 			if (outLights == null)
-				throw new CyUtil.BaseArgumentNullException("outLights");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("outLights");
 
 			// Gather this node if we are one
 			if (this is Public.ILightNode)

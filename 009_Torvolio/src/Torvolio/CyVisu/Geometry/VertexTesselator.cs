@@ -294,16 +294,14 @@ namespace Torvolio.CyVisu.Geometry
     /// </summary>
     /// <param name="Target">Target.</param>
     /// <param name="theCB">The callback.</param>
-    [DllImport("glu32.dll", EntryPoint = "gluTessCallback")]
-    private static extern void privSetCallback([In]Glu.GLUtesselator Target, Int32 Which, [In]myTessCombineCallback theCB);
+    private static void privSetCallback(Glu.GLUtesselator Target, int Which, myTessCombineCallback theCB) { Glu.gluTessCallback(Target, Which, theCB); }
 
     /// <summary>
     /// Set a callback within Glu.
     /// </summary>
     /// <param name="Target">Target.</param>
     /// <param name="theCB">The callback.</param>
-    [DllImport("glu32.dll", EntryPoint = "gluTessCallback")]
-    private static extern void privSetCallback([In]Glu.GLUtesselator Target, Int32 Which, [In]myTessVertexCallback theCB);
+    private static void privSetCallback(Glu.GLUtesselator Target, int Which, myTessVertexCallback theCB) { Glu.gluTessCallback(Target, Which, theCB); }
 
 
     // the two static variables which hold the instances of the delegates actually used

@@ -22,7 +22,8 @@ namespace Torvolio.CyVisu.Public
     /// <summary>
     /// Uses the TopColor, HighColor, LowColor and BottomColor of the renderer.
     /// </summary>
-    GradientColors			// draw simple color gradient
+    GradientColors,			// draw simple color gradient
+    NoBackground			// only clear to the background color, draw nothing over it
   }
 
 }

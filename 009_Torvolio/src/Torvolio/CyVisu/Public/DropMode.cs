@@ -21,7 +21,8 @@ namespace Torvolio.CyVisu.Public
     /// <summary>
     /// Values are numbered from zero in order, so new modes go at the end.
     /// </summary>
-    Ceiling				// object can only be moved along the ceiling
+    Ceiling,				// object can only be moved along the ceiling
+    Object				// object can be moved onto other objects
   }
 
 }

@@ -9,7 +9,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Textures;
 
 
 namespace Torvolio.CyVisu.Public

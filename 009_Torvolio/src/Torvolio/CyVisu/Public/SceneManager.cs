@@ -699,9 +699,9 @@ namespace Torvolio.CyVisu.Public
 				if (PathListItem.IsRelativePath(fileName))
 				{
 					// this is added for support of custom search paths
-					if ( fileTypeCategory == FileTypeCategoryType.Image )
+					if ( fileTypeCategory == FileTypeCategoryType.Images )
 					{
-						fileName = IOManager.IOCategories[FileTypeCategoryType.Image].DefaultPaths.GetAbsolutePath(fileName);
+						fileName = IOManager.IOCategories[FileTypeCategoryType.Images].DefaultPaths.GetAbsolutePath(fileName);
 					}
 					else if ( fileTypeCategory == FileTypeCategoryType.Texture )
 					{
@@ -737,9 +737,9 @@ namespace Torvolio.CyVisu.Public
 				
 				// try to construct a relative path from the fileName that was found ...
 				String fullFileName = null;
-				if ( fileTypeCategory == FileTypeCategoryType.Image )
+				if ( fileTypeCategory == FileTypeCategoryType.Images )
 				{
-					fullFileName = IOManager.IOCategories[FileTypeCategoryType.Image].DefaultPaths.GetRelativePath(fileName);
+					fullFileName = IOManager.IOCategories[FileTypeCategoryType.Images].DefaultPaths.GetRelativePath(fileName);
 				}
 				else if ( fileTypeCategory == FileTypeCategoryType.Texture )
 				{

@@ -19,5 +19,13 @@ namespace Torvolio.CyVisu.Public
         // Material
 
         Material,
+
+        // *******************************************************************
+        // Wireframe: the selected object's edges are drawn over it
+
+        Wireframe,
+
+        // BoundingBox: the frame of the selected object's bounds
+        BoundingBox = Frame,
     };
 }

@@ -4,7 +4,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Geometry;
-using Torvolio.CyVisu.Graphics;
 using Torvolio.CyVisu.Public;
 
 namespace Torvolio.CyVisu.Renderer

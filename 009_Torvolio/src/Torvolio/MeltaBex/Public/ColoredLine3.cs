@@ -2,10 +2,10 @@ using System;
 using System.Runtime.Serialization;
 
 using Torvolio.PrilaZo;
-using Torvolio.JalneRel;
-using Torvolio.JalneRel.Geo3D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 
-namespace Torvolio.MeltaBex.Public
+namespace Torvolio.CyVisu.Public
 {
 	/// <summary>
 	/// Data structure for the manual line rendering. Does not use the

@@ -1,9 +1,9 @@
 using System;
 
 using Torvolio.PrilaZo;
-using Torvolio.JalneRel;
+using Torvolio.CyMath;
 
-namespace Torvolio.MeltaBex.Public
+namespace Torvolio.CyVisu.Public
 {
 	/// <summary>
 	/// Describes a Measurement in Space. The difference to a measuremement node is,

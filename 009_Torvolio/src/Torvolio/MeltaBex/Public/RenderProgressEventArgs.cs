@@ -1,6 +1,6 @@
 using System;
 
-namespace Torvolio.MeltaBex.Public
+namespace Torvolio.CyVisu.Public
 {
 	/// <summary>
 	/// EventArgs for a progression event. The SceneManager does not throw progression

@@ -1,6 +1,6 @@
 using System;
 
-namespace Torvolio.MeltaBex.Public
+namespace Torvolio.CyVisu.Public
 {
 	/// <summary>
 	/// determines the texture translation mode

@@ -71,7 +71,7 @@ namespace Torvolio.PrilaZo.Globalization
             {
                 // An infinite wait only returns false if it is interrupted; the finally block
                 // still calls ReleaseMutex on that path.
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return;
                 }
@@ -184,7 +184,7 @@ namespace Torvolio.PrilaZo.Globalization
             try
             {
                 // Replace never adds; an unknown guid or locale leaves the dictionary unchanged.
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return;
                 }
@@ -262,7 +262,7 @@ namespace Torvolio.PrilaZo.Globalization
 
             try
             {
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return;
                 }
@@ -335,7 +335,7 @@ namespace Torvolio.PrilaZo.Globalization
         {
             try
             {
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return;
                 }
@@ -357,7 +357,7 @@ namespace Torvolio.PrilaZo.Globalization
         {
             try
             {
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return;
                 }
@@ -421,7 +421,7 @@ namespace Torvolio.PrilaZo.Globalization
         {
             try
             {
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     // Returns null only if the wait fails, which differs from the empty string
                     // returned when nothing is found.
@@ -530,7 +530,7 @@ namespace Torvolio.PrilaZo.Globalization
         {
             try
             {
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return (null);
                 }
@@ -573,7 +573,7 @@ namespace Torvolio.PrilaZo.Globalization
         {
             try
             {
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return (null);
                 }
@@ -632,7 +632,7 @@ namespace Torvolio.PrilaZo.Globalization
             // The mutex is taken even though only the passed list is read.
             try
             {
-                if (!m_mutex.WaitOne(-1, true))
+                if (!m_mutex.WaitOne(-1, false))
                 {
                     return( null );
                 }

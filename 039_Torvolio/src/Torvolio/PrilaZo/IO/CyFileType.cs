@@ -22,6 +22,11 @@ namespace Torvolio.PrilaZo.IO {
         Railings,
         Fences,
         PowerSymbols,
+        Texture,
+        Mesh,
+        Scene,
+        Cyg,
+        Characteristical,
         Unknown = 98,
         Custom = 99,
     }

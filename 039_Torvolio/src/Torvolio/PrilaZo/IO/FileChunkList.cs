@@ -161,7 +161,7 @@ namespace Torvolio.PrilaZo.IO
         }
 
         /// <summary>Returns a list holding copies of the chunks.</summary>
-        public object Clone()
+        public FileChunkList Copy()
         {
             FileChunkList clone = new FileChunkList(this.items.Count);
 
@@ -171,6 +171,11 @@ namespace Torvolio.PrilaZo.IO
             }
 
             return clone;
+        }
+
+        public object Clone()
+        {
+            return this.Copy();
         }
 
         int IList.Add(object value)

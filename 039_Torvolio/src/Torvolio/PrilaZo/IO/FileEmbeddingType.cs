@@ -7,5 +7,12 @@ namespace Torvolio.PrilaZo.IO {
         Always,
         OnlyIfNotFound,
         OnlyIfNotLocal,
+        Default,
+        Auto,
+        Embed,
+        EmbedUsedTextures,
+        EmbedUsedTexturesSave,
+        External,
+        NotCompressed,
     }
 }

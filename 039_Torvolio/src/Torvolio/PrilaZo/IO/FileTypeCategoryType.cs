@@ -5,6 +5,11 @@ namespace Torvolio.PrilaZo.IO {
     public enum FileTypeCategoryType {
         Backgrounds,
         NormalMaps,
+        Images,
+        Texture,
+        Picture,
+        PictureInput,
+        None,
         Custom = 99,
     }
 }

@@ -21,6 +21,13 @@ namespace Torvolio.PrilaZo.IO
             this.extensions = extensions;
         }
 
+        /// <summary>A file type with extensionCount empty extension slots, filled by the caller.</summary>
+        public FileTypeDescription(string description, int extensionCount)
+        {
+            this.description = description;
+            this.extensions = new string[extensionCount];
+        }
+
         /// <summary>Gets the description shown to the user.</summary>
         public string Description
         {

@@ -24,6 +24,8 @@ namespace Torvolio.PrilaZo.IO
             // The built-in categories of the catalog.
             ioCategories.Add(new FileTypeCategory(FileTypeCategoryType.Backgrounds, CyFileType.Image, -1));
             ioCategories.Add(new FileTypeCategory(FileTypeCategoryType.NormalMaps, CyFileType.Image, -1));
+            ioCategories.Add(new FileTypeCategory(FileTypeCategoryType.Images, CyFileType.Image, -1));
+            ioCategories.Add(new FileTypeCategory(FileTypeCategoryType.Texture, CyFileType.Texture, -1));
         }
 
         /// <summary>Gets the registers of all file types.</summary>

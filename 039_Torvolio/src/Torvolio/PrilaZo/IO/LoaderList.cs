@@ -979,6 +979,14 @@ namespace Torvolio.PrilaZo.IO
         #region ILoaderList members
 
         /// <summary>
+        /// Composes the file open filter with an "All files" filter at its end.
+        /// </summary>
+        public string ComposeOpenFilter()
+        {
+            return ComposeOpenFilter(true);
+        }
+
+        /// <summary>
         /// Composes a file save filter for the file types of the
         /// registered loaders to be used in common dialogs.
         /// </summary>

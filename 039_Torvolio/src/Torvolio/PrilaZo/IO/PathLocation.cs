@@ -7,5 +7,7 @@ namespace Torvolio.PrilaZo.IO {
         LocalUserPath,
         UserDefinedPath,
         HiddenPath,
+        /// <summary>An entry that only labels a place, not a path.</summary>
+        Location,
     }
 }

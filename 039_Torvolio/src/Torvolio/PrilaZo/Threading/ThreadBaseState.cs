@@ -6,5 +6,8 @@ namespace Torvolio.PrilaZo.Threading {
         Unknown,
         Running,
         Stopped,
+        InCycle,
+        Idle,
+        Exiting,
     }
 }

@@ -50,7 +50,7 @@ namespace Torvolio.PrilaZo.Win32
 			public uint dwDamageMask;
 		}
 
-		/// <summary>A BITMAPINFO with its BITMAPINFOHEADER fields written out (no colour table).</summary>
+		/// <summary>A BITMAPINFO with its BITMAPINFOHEADER fields written out and one colour table entry.</summary>
 		[StructLayout(LayoutKind.Sequential)]
 		public struct BITMAPINFO
 		{
@@ -65,6 +65,7 @@ namespace Torvolio.PrilaZo.Win32
 			public int biYPelsPerMeter;
 			public int biClrUsed;
 			public int biClrImportant;
+			public int colors;
 		}
 
 		/// <summary>The size of an outline font glyph, as wglUseFontOutlines returns it.</summary>

@@ -1,0 +1,81 @@
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using Xunit;
+
+namespace Torvolio.CyVisu.Tests
+{
+    public class SceneTests
+    {
+        public SceneTests()
+        {
+            // what the program's Main does before any view is made
+            SceneManager.StartupInitialize();
+        }
+
+        [Fact]
+        public void StartupMakesTheBuiltInMaterialsAndFactories()
+        {
+            Assert.Equal("Default material", SceneManager.DefaultMaterial.Name);
+            Assert.Equal(1.0, SceneManager.SelectionMaterial.BaseColor.r);
+            Assert.Equal(0.0, SceneManager.SelectionMaterial.BaseColor.g);
+            Assert.Same(SceneManager.FindMaterialFactory("BASEMATERIAL"), SceneManager.FindMaterialFactory("BaseMaterial"));
+            Assert.NotNull(SceneManager.CreateSceneNode("BoxNode"));
+        }
+
+        [Fact]
+        public void SceneBoundsFollowAddedAndRemovedObjects()
+        {
+            ISceneGraph scene = SceneManager.CreateSceneGraph();
+            ISceneNode box = SceneManager.CreateSceneNode("BoxNode");
+            scene.AddObject(box);
+            Assert.Equal(1, scene.Objects.Count);
+            Assert.Equal(-0.5, scene.WorldBounds.BoxMin.x, 6);
+            Assert.Equal(0.5, scene.WorldBounds.BoxMax.z, 6);
+
+            scene.RemoveObject(box);
+            Assert.Equal(0, scene.Objects.Count);
+            Assert.True(scene.WorldBounds.Empty);
+            SceneManager.DisposeSceneGraph(scene);
+        }
+
+        [Fact]
+        public void CameraKeepsItsViewWhenMovedAndRefusesAPositionOnItsTarget()
+        {
+            ICameraNode camera = SceneManager.CreateCameraNode();
+            camera.Target = new Vector3(0, 0, 0);
+            camera.Position = new Vector3(0, -10, 0);
+            Assert.Equal(1.0, camera.Direction.y, 6);
+
+            camera.Position = new Vector3(0, 0, 0.0001);
+            Assert.Equal(-10.0, camera.Position.y, 6);
+
+            camera.MoveTo(5, -10, 0);
+            Assert.Equal(5.0, camera.Target.x, 6);
+            Assert.Equal(1.0, camera.Direction.y, 6);
+        }
+
+        [Fact]
+        public void TesselatedPolygonWithHoleCoversOnlyTheRing()
+        {
+            Poly3Ex ring = new Poly3Ex(Square(0, 0, 10));
+            ring.AddContour(Square(4, 4, 2));
+            double area = 0;
+            foreach (Triangle3 triangle in Tesselator.Tesselate(ring))
+                area += triangle.Area;
+            Assert.Equal(96.0, area, 6);
+        }
+
+        private static Poly3 Square(double x, double y, double size)
+        {
+            Vector3List points = new Vector3List();
+            points.Add(new Vector3(x, y, 0));
+            points.Add(new Vector3(x + size, y, 0));
+            points.Add(new Vector3(x + size, y + size, 0));
+            points.Add(new Vector3(x, y + size, 0));
+            return new Poly3(points);
+        }
+    }
+}
