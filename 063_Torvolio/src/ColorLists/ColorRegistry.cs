@@ -51,10 +51,10 @@ namespace ColorLists
 			switch (sortOrder)
 			{
 			case Torvolio.CyGUI.Controls.ColorSelection.ColorsSortOrder.Alphabetical:
-				arrayList.Sort((IComparer)new h());
+				arrayList.Sort((IComparer)new ColorNameComparer());
 				break;
 			case Torvolio.CyGUI.Controls.ColorSelection.ColorsSortOrder.HSB:
-				arrayList.Sort((IComparer)new G());
+				arrayList.Sort((IComparer)new ColorHsbComparer());
 				break;
 			case Torvolio.CyGUI.Controls.ColorSelection.ColorsSortOrder.None:
 				break;

@@ -93,8 +93,8 @@ namespace Infragistics.Win.UltraWinDock
             Manager?.Relayout();
         }
 
-        /// <summary>Shows and pins the pane, brings it to the front of its area and focuses its control.</summary>
-        public void Activate()
+        /// <summary>Shows and pins the pane, brings it to the front of its area and focuses its control; false when the pane is in no dock manager.</summary>
+        public bool Activate()
         {
             closed = false;
             pinned = true;
@@ -102,6 +102,7 @@ namespace Infragistics.Win.UltraWinDock
             Manager?.Relayout();
             Control?.Focus();
             Manager?.OnPaneActivate(this);
+            return Manager != null;
         }
 
         internal void Detach()

@@ -327,9 +327,24 @@ namespace Infragistics.Win.UltraWinEditors
         public object ValueObject { get { return Value; } set { Value = Convert.ToInt32(value); } }
     }
 
+    /// <summary>
+    /// A picture box that draws its Image (or DefaultImage when there is none) centred, scaled by ScaleImage
+    /// (Never: actual size, OnlyWhenNeeded: shrunk to fit when larger, Always: fitted to the box) and, with
+    /// MaintainAspectRatio, keeping the image's width/height ratio; ImageTransparentColor is drawn see-through.
+    /// </summary>
     public class UltraPictureBox : PictureBox
     {
         private Appearance appearance = new Appearance();
+        private Image image;
+        private Image defaultImage;
+        private Color imageTransparentColor = Color.Transparent;
+        private ScaleImage scaleImage = ScaleImage.OnlyWhenNeeded;
+        private bool maintainAspectRatio = true;
+
+        public UltraPictureBox()
+        {
+            SetStyle(ControlStyles.ResizeRedraw | ControlStyles.OptimizedDoubleBuffer, true);
+        }
 
         public Appearance Appearance { get { return appearance; } set { appearance = value ?? new Appearance(); if (appearance.Image is Image img) Image = img; } }
         public Color BorderShadowColor { get; set; }
@@ -339,13 +354,56 @@ namespace Infragistics.Win.UltraWinEditors
             get { return base.BorderStyle == System.Windows.Forms.BorderStyle.None ? UIElementBorderStyle.None : UIElementBorderStyle.Solid; }
             set { base.BorderStyle = value == UIElementBorderStyle.None || value == UIElementBorderStyle.Default ? System.Windows.Forms.BorderStyle.None : System.Windows.Forms.BorderStyle.FixedSingle; }
         }
-        public Image DefaultImage { get; set; }
-        public Color ImageTransparentColor { get; set; }
-        public ScaleImage ScaleImage
-        {
-            get { return SizeMode == PictureBoxSizeMode.Zoom ? ScaleImage.Always : ScaleImage.Never; }
-            set { SizeMode = value == ScaleImage.Always || value == ScaleImage.OnlyWhenNeeded ? PictureBoxSizeMode.Zoom : PictureBoxSizeMode.Normal; }
-        }
+
+        /// <summary>The image shown; drawn by this control (the base picture box holds none).</summary>
+        public new Image Image { get { return image; } set { image = value; Invalidate(); } }
+        public Image DefaultImage { get { return defaultImage; } set { defaultImage = value; Invalidate(); } }
+        public Color ImageTransparentColor { get { return imageTransparentColor; } set { imageTransparentColor = value; Invalidate(); } }
+        public ScaleImage ScaleImage { get { return scaleImage; } set { scaleImage = value; Invalidate(); } }
+        public bool MaintainAspectRatio { get { return maintainAspectRatio; } set { maintainAspectRatio = value; Invalidate(); } }
         public DefaultableBoolean UseOsThemes { get; set; }
+
+        protected override void OnPaintBackground(PaintEventArgs e)
+        {
+            base.OnPaintBackground(e);
+            Image shown = image ?? defaultImage;
+            if (shown == null) return;
+            Rectangle target = ImageBounds(shown.Size, ClientRectangle);
+            if (target.Width <= 0 || target.Height <= 0) return;
+            if (imageTransparentColor.IsEmpty || imageTransparentColor.A == 0)
+            {
+                e.Graphics.DrawImage(shown, target);
+                return;
+            }
+            using (var attributes = new System.Drawing.Imaging.ImageAttributes())
+            {
+                attributes.SetColorKey(imageTransparentColor, imageTransparentColor);
+                e.Graphics.DrawImage(shown, target, 0, 0, shown.Width, shown.Height, GraphicsUnit.Pixel, attributes);
+            }
+        }
+
+        /// <summary>Where an image of <paramref name="size"/> is drawn in <paramref name="area"/>.</summary>
+        private Rectangle ImageBounds(Size size, Rectangle area)
+        {
+            if (size.Width <= 0 || size.Height <= 0) return Rectangle.Empty;
+            bool tooBig = size.Width > area.Width || size.Height > area.Height;
+            bool scale = scaleImage == ScaleImage.Always || ((scaleImage == ScaleImage.OnlyWhenNeeded || scaleImage == ScaleImage.Default) && tooBig);
+            int w = size.Width, h = size.Height;
+            if (scale)
+            {
+                if (maintainAspectRatio)
+                {
+                    double factor = Math.Min((double)area.Width / size.Width, (double)area.Height / size.Height);
+                    w = (int)Math.Round(size.Width * factor);
+                    h = (int)Math.Round(size.Height * factor);
+                }
+                else
+                {
+                    w = area.Width;
+                    h = area.Height;
+                }
+            }
+            return new Rectangle(area.X + (area.Width - w) / 2, area.Y + (area.Height - h) / 2, w, h);
+        }
     }
 }

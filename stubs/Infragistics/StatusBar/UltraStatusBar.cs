@@ -87,6 +87,7 @@ namespace Infragistics.Win.UltraWinStatusBar
         public UIElementBorderStyle BorderStyle { get; set; }
         public bool UseAppStyling { get; set; }
         public DefaultableBoolean WrapText { get; set; }
+        public bool ShowToolTips { get { return ShowItemToolTips; } set { ShowItemToolTips = value; } }
 
         internal void Rebuild()
         {

@@ -331,7 +331,15 @@ namespace Infragistics.Win.UltraWinToolbars
         }
     }
 
-    public class PopupControlContainerTool : ToolBase
+    /// <summary>A tool that opens a popup; ClosePopup closes it when it is open.</summary>
+    public abstract class PopupToolBase : ToolBase
+    {
+        protected PopupToolBase(string key) : base(key) { }
+
+        public abstract void ClosePopup();
+    }
+
+    public class PopupControlContainerTool : PopupToolBase
     {
         public PopupControlContainerTool(string key) : base(key) { }
 
@@ -346,7 +354,7 @@ namespace Infragistics.Win.UltraWinToolbars
         }
 
         /// <summary>Closes the popup that shows the control.</summary>
-        public void ClosePopup()
+        public override void ClosePopup()
         {
             if (openDropDown != null) openDropDown.Close();
             foreach (ToolStripItem item in items)
@@ -390,6 +398,7 @@ namespace Infragistics.Win.UltraWinToolbars
     {
         public ListToolItem Add(string key, string text) { var item = new ListToolItem(key, text); Add(item); return item; }
         public ListToolItem Add(string key, string text, bool isChecked) { var item = new ListToolItem(key, text, isChecked); Add(item); return item; }
+        public ListToolItem Insert(int index, string key, string text) { var item = new ListToolItem(key, text); Insert(index, item); return item; }
     }
 
     /// <summary>A tool that stands in a menu for a list of items, each clicked as the tool with that item.</summary>

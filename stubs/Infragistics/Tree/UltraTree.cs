@@ -104,7 +104,12 @@ namespace Infragistics.Win.UltraWinTree
             Tree?.UpdateCheckBoxes();
         }
 
-        public void Insert(int index, string key, string text) { Insert(index, new UltraTreeNode(key, text)); }
+        public UltraTreeNode Insert(int index, string key, string text)
+        {
+            var node = new UltraTreeNode(key, text);
+            Insert(index, node);
+            return node;
+        }
 
         protected override void OnRemoved(UltraTreeNode item)
         {

@@ -62,11 +62,13 @@ namespace Infragistics.Win
             return item;
         }
 
-        public void Add(ValueListItem item)
+        /// <summary>Adds <paramref name="item"/>; returns its index.</summary>
+        public int Add(ValueListItem item)
         {
             items.Add(item);
             item.List = this;
             OnChanged();
+            return items.IndexOf(item);
         }
 
         public void AddRange(ValueListItem[] range)
@@ -94,7 +96,8 @@ namespace Infragistics.Win
 
         public IEnumerator<ValueListItem> GetEnumerator() { return items.GetEnumerator(); }
         IEnumerator IEnumerable.GetEnumerator() { return items.GetEnumerator(); }
-        int IList.Add(object value) { Add((ValueListItem)value); return items.Count - 1; }
+        int IList.Add(object value) { return Add((ValueListItem)value); }
+        void ICollection<ValueListItem>.Add(ValueListItem item) { Add(item); }
         bool IList.Contains(object value) { return items.Contains(value as ValueListItem); }
         int IList.IndexOf(object value) { return items.IndexOf(value as ValueListItem); }
         void IList.Insert(int index, object value) { Insert(index, (ValueListItem)value); }

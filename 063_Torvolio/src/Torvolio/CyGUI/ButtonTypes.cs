@@ -15,8 +15,4 @@ namespace Torvolio.CyGUI
 		CheckButton
 	}
 
-	/// <summary>
-	/// Internal only, so it is not part of the public event surface.
-	/// </summary>
-	internal delegate void InternalEventHandler(object sender, InternalEventArgs e);
 }

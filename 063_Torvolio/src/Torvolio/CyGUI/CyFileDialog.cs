@@ -12,6 +12,7 @@ namespace Torvolio.CyGUI
 	using Torvolio.PrilaZo.Win32;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyGUI.Controls;
+	using Torvolio.WelneRel.Controls;
 	using Infragistics.Win;
 
 	/// <summary>
@@ -71,7 +72,7 @@ namespace Torvolio.CyGUI
 		/// </summary>
 		/// <seealso cref="Torvolio.CyUtil.IO.CyFileType"/>
 		public CyFileDialog()
-			: this(CyFileType.All, -1)
+			: this(CyFileType.Any, -1)
 		{	}
 		
 		/// <summary>
@@ -111,9 +112,9 @@ namespace Torvolio.CyGUI
 			imageList.ImageSize = new Size(16, 16);
 			sortOrders = new List<SortOrder>();
 			fileListView.ListViewItemSorter = new ColumnSorter();
-			// There is one sort order per list column, all starting at none. cdh is fileListView,
+			// There is one sort order per list column, all starting at none. FileListView is fileListView,
 			// so the columns are the ones InitializeComponent added above.
-			for (int c = 0; c < this.cdh.Columns.Count; c++)
+			for (int c = 0; c < this.FileListView.Columns.Count; c++)
 			{
 				sortOrders.Add(SortOrder.None);
 			}
@@ -388,7 +389,7 @@ namespace Torvolio.CyGUI
 		#endregion
 
 		#region Internal properties
-		internal CatalogListView cdh
+		internal CatalogListView FileListView
 		{
 			get
 			{
@@ -396,7 +397,7 @@ namespace Torvolio.CyGUI
 			}
 		}
 		
-		internal ComboBox cdi
+		internal ComboBox FilterComboBox
 		{
 			get
 			{
@@ -404,7 +405,7 @@ namespace Torvolio.CyGUI
 			}
 		}
 		
-		internal bool cdj
+		internal bool PreviewEnabled
 		{
 			set
 			{
@@ -421,7 +422,7 @@ namespace Torvolio.CyGUI
 		/// </summary>
 		public new DialogResult ShowDialog()
 		{
-			return ShowDialog(null);
+			return ShowDialog((IWin32Window)null);
 		}
 
 		/// <summary>
@@ -463,7 +464,7 @@ namespace Torvolio.CyGUI
 			
 			//
 			// Set the dialog arguments like DialogResult.Cancel
-			this.bhf = new CyFinishDialogEventArgs(DialogResult.Cancel);
+			this.finishDialogArgs = new CyFinishDialogEventArgs(DialogResult.Cancel);
 			fileListView.EnableDoubleBuffering();
 			bool reset = true;
 			// If the preset file cannot be selected in the list, Reset brings the preview pane in
@@ -479,7 +480,7 @@ namespace Torvolio.CyGUI
 			
 			//
 			// ShowDialog
-			DialogResult recallDialogResult = base.ShowDialog(owner, null);
+			DialogResult recallDialogResult = base.ShowDialog(owner, (CyDialogData)null);
 			if (recallDialogResult == DialogResult.OK)
 			{
 				if (this is CyOpenFileDialog && du == null)
@@ -735,8 +736,8 @@ namespace Torvolio.CyGUI
 			SetChosenFile(e.Item.FileName);
 			// This marks the finish arguments as OK directly, so the OK checks in
 			// OnFinishingDialog are not run here.
-			this.bhf.Cancel = false;
-			this.bhf.Result = DialogResult.OK;
+			this.finishDialogArgs.Cancel = false;
+			this.finishDialogArgs.Result = DialogResult.OK;
 			this.DialogResult = DialogResult.OK;
 			Close();
 		}
@@ -1079,7 +1080,7 @@ namespace Torvolio.CyGUI
 		#region Reset
 		private void Reset()
 		{
-			// The preview counts as on only when the checkbox is both enabled and checked. cdj
+			// The preview counts as on only when the checkbox is both enabled and checked. PreviewEnabled
 			// sets both together.
 			if (previewCheckBox.Enabled == true && previewCheckBox.Checked == true)
 			{
@@ -1126,7 +1127,7 @@ namespace Torvolio.CyGUI
 			this.titleColumn = new System.Windows.Forms.ColumnHeader();
 			this.dateColumn = new System.Windows.Forms.ColumnHeader();
 			this.sizeColumn = new System.Windows.Forms.ColumnHeader();
-			this.favListBox = new Torvolio.CyGUI.Controls.FavListBox();
+			this.favListBox = new Torvolio.WelneRel.Controls.FavListBox();
 			this.listBar = new Torvolio.CyGUI.Base.CyListBar();
 			this.itemDesktop = new Torvolio.CyGUI.Base.CyListBarItem();
 			this.itemMyComputer = new Torvolio.CyGUI.Base.CyListBarItem();

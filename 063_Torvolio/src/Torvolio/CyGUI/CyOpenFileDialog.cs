@@ -31,7 +31,7 @@ namespace Torvolio.CyGUI
 		/// Initializes a new instance of CyOpenFileDialog
 		/// </summary>
 		public CyOpenFileDialog()
-			: this(CyFileType.Common, -1, null, null, (FileTypeDescriptionList) null)
+			: this(CyFileType.Any, -1, null, null, (FileTypeDescriptionList) null)
 		{
 		}
 
@@ -39,7 +39,7 @@ namespace Torvolio.CyGUI
         /// Initializes a new instance of CyOpenFileDialog
         /// </summary>
         public CyOpenFileDialog(FileTypeDescriptionList fileTypeDescriptionList)
-			: this(CyFileType.Common, -1, null, IOManager.IORegistry[CyFileType.Common].Loaders, fileTypeDescriptionList)
+			: this(CyFileType.Any, -1, null, IOManager.IORegistry[CyFileType.Any].Loaders, fileTypeDescriptionList)
 		{
 		}
 
@@ -78,7 +78,7 @@ namespace Torvolio.CyGUI
 		/// <param name="fileTypeID">fileTypeID</param>
 		/// <param name="loaderList">The LoaderList to show supported file formats based on</param>
 		public CyOpenFileDialog(int fileTypeID, LoaderList loaderList)
-			: this(CyFileType.UserDefined, fileTypeID, null, loaderList, (FileTypeDescriptionList)null)
+			: this(CyFileType.Custom, fileTypeID, null, loaderList, (FileTypeDescriptionList)null)
 		{
 		}
 
@@ -97,47 +97,47 @@ namespace Torvolio.CyGUI
 			InitializeComponent();
 
 			Icon = VersionResources.AppIcon;
-			dialogerrorprovider.AutoUpdate = false;
+			FileListView.AutoUpdate = false;
 
 			string titleformat = ResourceHelper.GetString("strOpenTitle");
 
 			// A user-defined type with a non-negative id takes its title from the id registry
 			// entry; otherwise the enum entry is used.
-			if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
+			if (fileType == CyFileType.Custom && fileTypeID >= 0)
 				Text = String.Format(titleformat, IOManager.IORegistry[fileTypeID].LocalizedFileTypeName);
 			else
 				Text = String.Format(titleformat,IOManager.IORegistry[fileType].LocalizedFileTypeName);
 
-			filefiltercombobox.Items.Clear();
+			FilterComboBox.Items.Clear();
 			if (loaderList != null)
 			{
 				// With a loader list, the first entry is the combined filter across all loaders,
 				// followed by one entry per loader and file type.
-				filefiltercombobox.Items.Add(new FileFilterComboItem(loaderList));
+				FilterComboBox.Items.Add(new FileFilterComboItem(loaderList));
 				foreach (ILoader l in loaderList)
                     foreach (IFileTypeDescription ft in l.SupportedFileTypes)
-                        filefiltercombobox.Items.Add(new FileFilterComboItem(ft,l));
+                        FilterComboBox.Items.Add(new FileFilterComboItem(ft,l));
 			}
 			else if (loader != null)
 			{
                 foreach (IFileTypeDescription ft in loader.SupportedFileTypes)
-                    filefiltercombobox.Items.Add(new FileFilterComboItem(ft,loader));
+                    FilterComboBox.Items.Add(new FileFilterComboItem(ft,loader));
 			}
 			else if (fileTypeDescriptionList != null)
 			{
                 // These entries carry a null loader, since loader is null in this branch.
                 foreach (IFileTypeDescription ft in fileTypeDescriptionList)
-                    filefiltercombobox.Items.Add(new FileFilterComboItem(ft, loader));
+                    FilterComboBox.Items.Add(new FileFilterComboItem(ft, loader));
 			}
 			// An extra default entry is always appended, so the combo is never empty and index 0
 			// is valid.
-			filefiltercombobox.Items.Add(new FileFilterComboItem());
-			filefiltercombobox.SelectedIndex = 0;
+			FilterComboBox.Items.Add(new FileFilterComboItem());
+			FilterComboBox.SelectedIndex = 0;
 
 			// Stays null unless the id overload is used, which selects the enum registry below.
 			IORegister ioreg = null;
 
-            if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
+            if (fileType == CyFileType.Custom && fileTypeID >= 0)
 				ioreg = IOManager.IORegistry[fileTypeID];
 
 			//If Filetype is UserDefined some fileTypeId overload must be used.
@@ -163,9 +163,9 @@ namespace Torvolio.CyGUI
 
 			// Error updates are suspended during setup and resumed only after filters and the
 			// initial folder are set.
-			dialogerrorprovider.AutoUpdate = true;
+			FileListView.AutoUpdate = true;
 
-			showanythingbox = true;
+			PreviewEnabled = true;
 		}
 
 		#endregion
@@ -202,7 +202,7 @@ namespace Torvolio.CyGUI
 		{
 			get
 			{
-				return chosenloader;
+				return du;
 			}
 		}
 
@@ -216,7 +216,7 @@ namespace Torvolio.CyGUI
 			{
 				// Only loaders implementing ILoaderOptionsProvider expose options; others, or no
 				// chosen loader, give null.
-				ILoaderOptionsProvider loaderOptionsProvider = chosenloader as Torvolio.PrilaZo.IO.ILoaderOptionsProvider;
+				ILoaderOptionsProvider loaderOptionsProvider = du as Torvolio.PrilaZo.IO.ILoaderOptionsProvider;
 				if (loaderOptionsProvider != null)
 					return loaderOptionsProvider.LoaderOptions;
 				return null;

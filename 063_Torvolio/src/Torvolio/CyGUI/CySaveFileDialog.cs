@@ -30,7 +30,7 @@ namespace Torvolio.CyGUI
 		/// Initializes a new instance of CySaveFileDialog
 		/// </summary>
 		public CySaveFileDialog()
-            : this(CyFileType.Common, -1, null, null, null)
+            : this(CyFileType.Any, -1, null, null, null)
 		{
 		}
 
@@ -69,7 +69,7 @@ namespace Torvolio.CyGUI
 		/// <param name="fileTypeID">fileTypeID</param>
 		/// <param name="writerList">The writer list.</param>
 		public CySaveFileDialog(int fileTypeID, WriterList writerList)
-			: this(CyFileType.UserDefined, fileTypeID, null, writerList, null)
+			: this(CyFileType.Custom, fileTypeID, null, writerList, null)
 		{
 		}
 
@@ -90,53 +90,53 @@ namespace Torvolio.CyGUI
             InitializeComponent();
 
             Icon = VersionResources.AppIcon;
-            dialogerrorprovider.AutoUpdate = false;
+            FileListView.AutoUpdate = false;
 
         	string titleformat = ResourceHelper.GetString("strSaveTitle");
 
 			// Same title rule as the registry choice below: the id entry is used only for
 			// user-defined types with id >= 0.
-			if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
+			if (fileType == CyFileType.Custom && fileTypeID >= 0)
 				Text = String.Format(titleformat, IOManager.IORegistry[fileTypeID].LocalizedFileTypeName);
 			else
 				Text = String.Format(titleformat, IOManager.IORegistry[fileType].LocalizedFileTypeName);
 
 			IORegister foo;
-			if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
+			if (fileType == CyFileType.Custom && fileTypeID >= 0)
 				foo = IOManager.IORegistry[fileTypeID];
 			else
 				foo = IOManager.IORegistry[fileType]; 
 
-            filefiltercombobox.Items.Clear();
+            FilterComboBox.Items.Clear();
             
             // An explicit description plus writer yields exactly one filter and overrides the
             // lists.
             if (fileDesc != null && writer != null)
             {
-                filefiltercombobox.Items.Add(new FileFilterComboItem(fileDesc,writer));
+                FilterComboBox.Items.Add(new FileFilterComboItem(fileDesc,writer));
             }
             else if (writerList != null && writerList.Count > 0)
             {
                 foreach (IWriter w in writerList)
                     foreach (IFileTypeDescription ft in w.SupportedFileTypes)
-                        filefiltercombobox.Items.Add(new FileFilterComboItem(ft,w));
+                        FilterComboBox.Items.Add(new FileFilterComboItem(ft,w));
             }
             else if (writer != null)
             {
                 foreach (IFileTypeDescription ft in writer.SupportedFileTypes)
-                    filefiltercombobox.Items.Add(new FileFilterComboItem(ft,writer));
+                    FilterComboBox.Items.Add(new FileFilterComboItem(ft,writer));
             }
             else
             {
                 // Entries from the registry carry a null writer, since writer is null here.
                 foreach (IFileTypeDescription ws in foo.WritableFileTypes)
-                    filefiltercombobox.Items.Add(new FileFilterComboItem(ws,writer));
+                    FilterComboBox.Items.Add(new FileFilterComboItem(ws,writer));
             }
             // The default entry is added only when nothing else was listed, unlike the open dialog
             // which always appends it.
-            if (filefiltercombobox.Items.Count == 0)
-                filefiltercombobox.Items.Add(new FileFilterComboItem());
-            filefiltercombobox.SelectedIndex = 0;
+            if (FilterComboBox.Items.Count == 0)
+                FilterComboBox.Items.Add(new FileFilterComboItem());
+            FilterComboBox.SelectedIndex = 0;
             
             string path = foo.DefaultPaths.LastUsedPath;
 			// The fallback is the user path, not the default path the open dialog uses.
@@ -159,9 +159,9 @@ namespace Torvolio.CyGUI
 			}
 			initialFolder = new FileSystemFolder(path);
             
-            dialogerrorprovider.AutoUpdate = true;
+            FileListView.AutoUpdate = true;
             // The save dialog hides the box the open dialog shows.
-            showanythingbox = false;
+            PreviewEnabled = false;
 		}
 
 		#endregion
@@ -191,7 +191,7 @@ namespace Torvolio.CyGUI
 		{
 			get
 			{
-				return chosenwriter;
+				return dw;
 			}
 		}
 
@@ -212,11 +212,11 @@ namespace Torvolio.CyGUI
 			set
 			{
 				// Out-of-range indices are ignored; negative values reach SelectedIndex unchecked.
-				if (filefiltercombobox.Items.Count <= value)
+				if (FilterComboBox.Items.Count <= value)
 				{
 					return;
 				}
-				filefiltercombobox.SelectedIndex = value;
+				FilterComboBox.SelectedIndex = value;
 			}
 		}
 
@@ -229,8 +229,8 @@ namespace Torvolio.CyGUI
 			get
 			{
 				// Null until a writer has been chosen.
-				if (chosenwriter != null)
-					return chosenwriter.WriterOptions;
+				if (dw != null)
+					return dw.WriterOptions;
 				return null;
 			}
 		}

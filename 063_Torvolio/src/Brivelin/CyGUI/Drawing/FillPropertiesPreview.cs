@@ -4,11 +4,11 @@ using System.Drawing;
 using System.Drawing.Design;
 using System.Drawing.Drawing2D;
 using System.Runtime.CompilerServices;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
 
-namespace Brivelin.CyGUI.Drawing
+namespace Torvolio.CyCore.Graphics2D
 {
 	/// <summary>
 	/// Clickable preview that paints a fill and opens the fill dialog on click.

@@ -346,12 +346,52 @@ namespace Torvolio.CyGUI.Base
 		//
 		internal virtual void OnUpdateDialog(CyDialogUpdateEventArgs c)
 		{
-			//
+			OnUpdateUI(c);
+			OnStateRefresh();
+		}
+
+		/// <summary>
+		/// Shows the function buttons the dialog's current data supports.
+		/// </summary>
+		internal virtual void OnUpdateUI(CyDialogUpdateEventArgs e)
+		{
+			UpdateDynamicFunctionButtonsVisibility(e);
+		}
+
+		internal virtual void UpdateDynamicFunctionButtonsVisibility(CyDialogUpdateEventArgs e)
+		{
+			RelocateDynamicButtons();
+		}
+
+		/// <summary>
+		/// Enables the buttons that depend on the state of the data (Apply).
+		/// </summary>
+		internal virtual void UpdateContextButtonsStatus()
+		{
+		}
+
+		internal virtual void AdaptMinimumDialogHeight()
+		{
+			AdaptDialogHeight();
+		}
+
+		/// <summary>
+		/// Makes the dialog at least as high as its buttons need.
+		/// </summary>
+		internal virtual void AdaptDialogHeight()
+		{
+			if (Height < minimumDialogHeight)
+				Height = minimumDialogHeight;
+		}
+
+		internal virtual void ActivateInitiallyFocusedControl()
+		{
+			ActivateInitiallyFocusedControl(initiallyFocusedControl);
 		}
 		//
 		internal virtual void OnStateRefresh()
 		{
-			//
+			UpdateContextButtonsStatus();
 		}
 		#endregion		
 

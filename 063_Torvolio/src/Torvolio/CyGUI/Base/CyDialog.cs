@@ -4,11 +4,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.BaseObjects;
-using Torvolio.CyVisu.Drawing;
-using Torvolio.CyVisu.Drawing.Events;
-using Torvolio.CyVisu.Drawing.Visuals;
-using Torvolio.CyMath.Vectors;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
@@ -198,7 +193,7 @@ namespace Torvolio.CyGUI.Base
             switch (UpdateDialogData(true))
             {
                 case UpdateDialogDataResult.DataValidated:
-                    data.OnDataChanged(e);
+                    data.OnChanged(e);
                     break;
                 case UpdateDialogDataResult.DataInvalid:
                     // Validated stays false until the data marks it valid again, so OK is refused
@@ -234,9 +229,9 @@ namespace Torvolio.CyGUI.Base
                     Text = data.DialogTitle;
                 if (CustomizedDialogTitle != null)
                     Text = CustomizedDialogTitle;
-                initEventArgs = new CyInitDialogEventArgs(data);
-                RaiseInitDialog(initEventArgs);
-                finishEventArgs = new CyFinishDialogEventArgs(data, DialogResult.Cancel);
+                initDialogArgs = new CyInitDialogEventArgs(data);
+                OnInitDialog(initDialogArgs);
+                finishDialogArgs = new CyFinishDialogEventArgs(data, DialogResult.Cancel);
                 if (data != null)
                 {
                     data.UpdateDialog += new CyUpdateDialogEventHandler(OnUpdateDialog);
@@ -286,7 +281,7 @@ namespace Torvolio.CyGUI.Base
                     CyDialogDefaultsEventArgs eventArgs = new CyDialogDefaultsEventArgs();
                     // The second index argument is true, so the category is asked for even if it
                     // does not yet exist.
-                    eventArgs.ConfigCategory = GlobalConfig.Categories[data.GetCategoryName(), true];
+                    eventArgs.ConfigCategory = GlobalConfig.Categories[data.GetCategoryName(CyConfigCategoryType.DefaultDialogData), true];
                     defaultsProvider.WriteDefaults(eventArgs);
                     data.OnWrittenDefaults(eventArgs);
                 }
@@ -351,7 +346,7 @@ namespace Torvolio.CyGUI.Base
                 { 
                     previewProvider.Preview3D = previewWindow.PreviewControl;
                     previewProvider.CreatePreviewObject();
-                    previewWindow.cfd = previewProvider;
+                    previewWindow.PreviewProvider = previewProvider;
                 }
                 previewWindow.Slide();
             }
@@ -453,12 +448,12 @@ namespace Torvolio.CyGUI.Base
 
         public DialogResult ShowDialog()
         {
-            return ShowDialog(null, null);
+            return ShowDialog(null, (CyDialogData)null);
         }
 
         public DialogResult ShowDialog(IWin32Window owner)
         {
-            return ShowDialog(owner, null);
+            return ShowDialog(owner, (CyDialogData)null);
         }
 
         public DialogResult ShowDialog(CyDialogData dataObject)
@@ -478,9 +473,9 @@ namespace Torvolio.CyGUI.Base
                 Text = data.DialogTitle;
             if (CustomizedDialogTitle != null)
                 Text = CustomizedDialogTitle;
-            initEventArgs = new CyInitDialogEventArgs(data);
-            RaiseInitDialog(initEventArgs);
-            finishEventArgs = new CyFinishDialogEventArgs(data, DialogResult.Cancel);
+            initDialogArgs = new CyInitDialogEventArgs(data);
+            OnInitDialog(initDialogArgs);
+            finishDialogArgs = new CyFinishDialogEventArgs(data, DialogResult.Cancel);
             if (data != null)
             {
                 data.UpdateDialog += new CyUpdateDialogEventHandler(OnUpdateDialog);
@@ -500,7 +495,7 @@ namespace Torvolio.CyGUI.Base
                 dataObject.CopyValuesFrom(data);
                 // The caller's object raises its change event only after it holds every accepted
                 // value, so listeners never see a partial copy.
-                dataObject.OnDataChanged();
+                dataObject.UpdateDialogData();
             }
             RemovePreviewObjectsFromDisplay();
             if (data != null)
@@ -545,9 +540,9 @@ namespace Torvolio.CyGUI.Base
                 Text = this.data.DialogTitle;
             if (CustomizedDialogTitle != null)
                 Text = CustomizedDialogTitle;
-            initEventArgs = new CyInitDialogEventArgs(this.data);
-            RaiseInitDialog(initEventArgs);
-            finishEventArgs = new CyFinishDialogEventArgs(this.data, DialogResult.Cancel);
+            initDialogArgs = new CyInitDialogEventArgs(this.data);
+            OnInitDialog(initDialogArgs);
+            finishDialogArgs = new CyFinishDialogEventArgs(this.data, DialogResult.Cancel);
             if (this.data != null)
             {
                 this.data.UpdateDialog += new CyUpdateDialogEventHandler(OnUpdateDialog);
@@ -566,7 +561,7 @@ namespace Torvolio.CyGUI.Base
                 dialogObject.ApplyDataToObject(this.data, null);
                 // This uses the field, not the list; if no item was picked at the index the field
                 // may be null here.
-                this.data.OnDataChanged(dialogObject);
+                this.data.UpdateDialogData(dialogObject);
                 dialogObject.FinalizeUpdate(updating);
             }
             RemovePreviewObjectsFromDisplay();
@@ -610,7 +605,7 @@ namespace Torvolio.CyGUI.Base
                 {
                     data.Changing = false;
                     data.Changed = false;
-                    data.OnDataChanged(dialogObject);
+                    data.UpdateDialogData(dialogObject);
                 }
                 if (updateHost)
                 {
@@ -623,6 +618,19 @@ namespace Torvolio.CyGUI.Base
         /// Derived dialogs override this: with true it reads the controls into the data, with false
         /// it writes the data to the controls.
         /// </summary>
+        /// <summary>
+        /// The dialog is closed: its preview window goes and the data no longer shows its preview
+        /// object there.
+        /// </summary>
+        private void RemovePreviewObjectsFromDisplay()
+        {
+            if (previewWindow != null)
+                previewWindow.Close();
+            ICyDialogPreviewProvider previewProvider = data as ICyDialogPreviewProvider;
+            if (previewProvider != null)
+                previewProvider.Preview3D = null;
+        }
+
         protected virtual UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             return UpdateDialogDataResult.NoOperation;

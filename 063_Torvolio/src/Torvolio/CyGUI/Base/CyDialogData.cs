@@ -12,11 +12,9 @@ namespace Torvolio.CyGUI.Base
     using Infragistics.Win.UltraWinTabControl;
 
     using Torvolio.PrilaZo;
-    using Torvolio.PrilaZo.File;
     using Torvolio.CyMath;
     using Torvolio.PrilaZo.Serialization;
     using Torvolio.PrilaZo.Configuration;
-    using Torvolio.CyGUI.Text;
 
     /// <summary>
     /// Base class that holds the information to be modified.
@@ -185,6 +183,42 @@ namespace Torvolio.CyGUI.Base
         /// <param name="eventArgs">
         /// An instance containing the event data.
         /// </param>
+        /// <summary>
+        /// The dialog changed this data: it now differs from its object (Apply is enabled) and a
+        /// preview shows the change.
+        /// </summary>
+        public
+        void
+        OnChanged(
+            EventArgs e
+            )
+        {
+            Changed = true;
+            UpdatePreviewObject(e);
+        }
+
+        /// <summary>
+        /// The values of the dialog were copied into this data (dialog closed with OK).
+        /// </summary>
+        public
+        void
+        UpdateDialogData()
+        {
+            FireAppliedToData();
+        }
+
+        /// <summary>
+        /// This data was applied to its object (OK or Apply of the dialog).
+        /// </summary>
+        public
+        void
+        UpdateDialogData(
+            object target
+            )
+        {
+            FireAppliedToObject(target);
+        }
+
         protected internal
         virtual
         void

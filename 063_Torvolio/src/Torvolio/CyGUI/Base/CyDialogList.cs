@@ -5,7 +5,6 @@ using System.ComponentModel.Design;
 using System.ComponentModel.Design.Serialization;
 using System.Drawing;
 using System.Windows.Forms;
-using Torvolio.CyGUI.Base.Design;
 using Torvolio.PrilaZo;
 
 namespace Torvolio.CyGUI.Base {
@@ -98,19 +97,19 @@ namespace Torvolio.CyGUI.Base {
 				// While the parent dialog is still hidden, the incoming page is flagged before
 				// selection, which happens during initial preselection.
 				if (((value != null) && (base.ParentPageDialog != null)) && !base.ParentPageDialog.Visible) {
-					value.btc = true;
+					value.selectedBeforeShown = true;
 				}
 				// DoSelectPage returns true when a handler cancelled, so the list bar selection is
 				// put back on the requested page's item with item-click handling suppressed.
 				if (!this.DoSelectPage(value)) {
 					// The flag makes listBar_ItemClick ignore the clicks raised by the
 					// programmatic reselection below.
-					this.blp = true;
+					this.LockUIStateUpdate = true;
 					this.listBar.ClearSelection();
 					if (value != null) {
-						this.listBar.SelectItem(value.cey);
+						this.listBar.SelectItem(value.ListBarItem);
 					}
-					this.blp = false;
+					this.LockUIStateUpdate = false;
 				}
 			}
 		}
@@ -154,7 +153,7 @@ namespace Torvolio.CyGUI.Base {
 			set => this.splitter.Visible = value;
 		}
 
-		internal CyListBar cdz => this.listBar;
+		internal CyListBar ListBar => this.listBar;
 
 		/// <summary>
 		/// Moves focus to the previous or next page in tree order when tabbing leaves the edge of a
@@ -179,7 +178,7 @@ namespace Torvolio.CyGUI.Base {
 			}
 		}
 
-		internal void bjr(CyListBarItem listItem) {
+		internal void SelectListBarItem(CyListBarItem listItem) {
 			if (listItem != null) {
 				this.listBar.SelectItem(listItem);
 			}
@@ -226,7 +225,7 @@ namespace Torvolio.CyGUI.Base {
 		/// Inserts the list item at the node's index and maps item to node, so selection and hit
 		/// testing can resolve the node from the item.
 		/// </summary>
-		internal override void __n278a950d464739a4a42fbe86(CyPageNode parentPageNode, CyPageNode pageNode) {
+		internal override void CyDialogPageContainer_AddParentTabStop(CyPageNode parentPageNode, CyPageNode pageNode) {
 			CyListBar.CyListBarItemCollection items1 = this.listBar.Items;
 			CyListBarItem listItem;
 			if (pageNode.ListImage != null) {
@@ -236,10 +235,10 @@ namespace Torvolio.CyGUI.Base {
 				listItem = new CyListBarItem(pageNode.Text, (Image)null);
 			}
 			items1.Insert(pageNode.Index, listItem);
-			pageNode.cey = listItem;
-			this.pageNodeTable[pageNode.cey] = pageNode;
+			pageNode.ListBarItem = listItem;
+			this.pageNodeTable[pageNode.ListBarItem] = pageNode;
 			if (pageNode.IsShared) {
-				pageNode.ceu = this.bly(pageNode.SharedPageType);
+				pageNode.SharedPageInstance = this.GetSharedPageInstance(pageNode.SharedPageType);
 			}
 			pageNode.DialogPage.TabOut += new CyPageTabOutHandler(this.OnPageTabOut);
 		}
@@ -248,12 +247,12 @@ namespace Torvolio.CyGUI.Base {
 		/// Unregisters the item before clearing the node's reference to it, because the table is
 		/// keyed by that item.
 		/// </summary>
-		internal override void __ne09786cc037a1fa2729e6960(CyPageNode pageNode) {
-			this.pageNodeTable.Remove(pageNode.cey);
-			if (pageNode.cey.ListBar != null) {
-				pageNode.cey.ListBar.Items.Remove(pageNode.cey);
+		internal override void CyDialogPageContainer_DeleteTabStop(CyPageNode pageNode) {
+			this.pageNodeTable.Remove(pageNode.ListBarItem);
+			if (pageNode.ListBarItem.ListBar != null) {
+				pageNode.ListBarItem.ListBar.Items.Remove(pageNode.ListBarItem);
 			}
-			pageNode.cey = null;
+			pageNode.ListBarItem = null;
 			pageNode.DialogPage.TabOut -= new CyPageTabOutHandler(this.OnPageTabOut);
 		}
 
@@ -299,7 +298,7 @@ namespace Torvolio.CyGUI.Base {
 			// activated.
 			if ((preInit != null) && preInit.PreInitialized) {
 				preInit.PostInitialize();
-				newPageNode.DialogPage.__n2ac27c69ca6685bd00175092(base.ParentPageDialog.bhe);
+				newPageNode.DialogPage.OnInitialize(base.ParentPageDialog.initDialogArgs);
 			}
 			this.FirePageActivating(args);
 			if (newPageNode != null) {
@@ -309,14 +308,14 @@ namespace Torvolio.CyGUI.Base {
 				return true;
 			}
 			// Suppresses listBar_ItemClick while the list bar selection is synced to the new page.
-			this.blp = true;
-			if ((newPageNode != null) && this.listBar.Items.Contains(newPageNode.cey)) {
-				this.listBar.SelectItem(newPageNode.cey);
+			this.LockUIStateUpdate = true;
+			if ((newPageNode != null) && this.listBar.Items.Contains(newPageNode.ListBarItem)) {
+				this.listBar.SelectItem(newPageNode.ListBarItem);
 			}
 			else {
 				this.listBar.ClearSelection();
 			}
-			this.blp = false;
+			this.LockUIStateUpdate = false;
 			// The old page is hidden before the new one is shown, and not at all when both nodes
 			// share the page.
 			if ((prev != null) && !nextPageIsDeleted) {
@@ -377,7 +376,7 @@ namespace Torvolio.CyGUI.Base {
 		/// </summary>
 		protected virtual CyPageNode[] GetOrderedPageNodes() {
 			ArrayList treeNodes = new ArrayList();
-			foreach (CyPageNode pageNode in this.blr.PageNodes) {
+			foreach (CyPageNode pageNode in this.basePageNode.PageNodes) {
 				this.CollectPageNodes(pageNode, treeNodes);
 			}
 			CyPageNode[] retVal = new CyPageNode[treeNodes.Count];
@@ -393,13 +392,13 @@ namespace Torvolio.CyGUI.Base {
 			return (this.pageNodeTable[item] as CyPageNode);
 		}
 
-		internal override void __n0ccddbd3747360246a800f8d() {
+		internal override void PageControl_InitializeLayout() {
 		}
 
 		/// <summary>
 		/// Sizes the control to fit the largest page plus the list bar, splitter and header.
 		/// </summary>
-		internal override void __n0eac743e7b410665e2df08e9() {
+		internal override void PageControl_AdjustLayout() {
 			Size size = base.GetMaxPageExtent();
 			size.Width += this.listBar.Width;
 			size.Width += this.splitter.Width;
@@ -410,7 +409,7 @@ namespace Torvolio.CyGUI.Base {
 		private void listBar_ItemClick(object sender, CyListBarItemClickEventArgs e) {
 			// Skipped while the selection is changed in code, so a programmatic sync doesn't start
 			// another page switch.
-			if (!this.blp) {
+			if (!this.LockUIStateUpdate) {
 				this.lastPageNode = this.SelectedPageNode;
 				CyPageNode newPageNode = (CyPageNode)this.pageNodeTable[e.ListBarItem];
 				this.DoSelectPage(newPageNode);
@@ -424,7 +423,7 @@ namespace Torvolio.CyGUI.Base {
 		private void splitter_SplitterMoved(object sender, SplitterEventArgs e) {
 			this.LayoutPageContainer();
 			if (base.ParentPageDialog != null) {
-				base.ParentPageDialog.__n0eac743e7b410665e2df08e9();
+				base.ParentPageDialog.PageControl_AdjustLayout();
 			}
 		}
 
@@ -434,7 +433,7 @@ namespace Torvolio.CyGUI.Base {
 				CyDialogPage page = (CyDialogPage)e.Control;
 				// Any page added as a child control is linked back to this container and laid out
 				// under the header.
-				page.ceb = this;
+				page.PageContainer = this;
 				this.ResizePage(page);
 			}
 		}

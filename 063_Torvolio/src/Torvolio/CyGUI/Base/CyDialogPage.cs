@@ -10,7 +10,6 @@ namespace Torvolio.CyGUI.Base
 	using System.Windows.Forms;
 	using Torvolio.PrilaZo;
 	using Torvolio.PrilaZo.Configuration;
-	using Torvolio.CyGUI.Base.Design;
 	using Infragistics.Win;
 	using Infragistics.Win.Misc;
 	using Infragistics.Win.UltraWinEditors;
@@ -31,7 +30,6 @@ namespace Torvolio.CyGUI.Base
 		}
 	}
 
-	public delegate void CyPageTabOutHandler(CyPageNode node, CyPageTabOutEventArgs e);
 
 	#endregion
 
@@ -751,7 +749,7 @@ namespace Torvolio.CyGUI.Base
 				{
 					dialogData.Changing = false;
 					dialogData.Changed = false;
-					dialogData.OnWritingToObject(inst);
+					dialogData.UpdateDialogData(inst);
 				}
 				// FinalizeUpdate always follows InitializeUpdate, even if the apply failed, so an
 				// update never stays open.
@@ -784,7 +782,7 @@ namespace Torvolio.CyGUI.Base
 			{
 				// The category is created if it is missing, so the provider always gets a section
 				// to write to.
-				string catName = dialogData.GetCategoryName(CyConfigCategoryType.Dialog);
+				string catName = dialogData.GetCategoryName(CyConfigCategoryType.DefaultDialogData);
 				e.ConfigCategory = GlobalConfig.Categories[catName, true];
 				defaultsProvider.WriteDefaults(e);
 				dialogData.OnWrittenDefaults(e);

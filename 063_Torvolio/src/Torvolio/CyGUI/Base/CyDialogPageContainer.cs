@@ -5,8 +5,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyMath;
-using Torvolio.CyVisual;
-using Torvolio.CyVisual.Geometry;
 using Torvolio.PrilaZo;
 
 

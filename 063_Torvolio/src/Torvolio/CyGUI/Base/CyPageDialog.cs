@@ -797,7 +797,7 @@ namespace Torvolio.CyGUI.Base {
 				}
 			} catch(Exception safeException) {
 				// A failure during Apply is logged and not rethrown, so the dialog stays usable.
-				Logging.Log(this, "btnApply_Click", safeException.Message, LoggingType.Exception);
+				Logging.Log(this, "btnApply_Click", safeException.Message, LoggingType.Error);
 			}
 		}
 		
@@ -1466,6 +1466,43 @@ namespace Torvolio.CyGUI.Base {
 			this.StartPosition = ((System.Windows.Forms.FormStartPosition)(resources.GetObject("$this.StartPosition")));
 			this.Text = resources.GetString("$this.Text");
 		}
+
+		#region Page container callbacks
+		/// <summary>
+		/// The data of a page changed its state: the Apply button follows it.
+		/// </summary>
+		internal void UpdateUIControls() {
+			OnStateRefresh();
+		}
+
+		/// <summary>
+		/// A page was activated: the function buttons follow the new page's data.
+		/// </summary>
+		internal void DialogPageContainer_PageActivated(CyDialogUpdateEventArgs e) {
+			OnUpdateUI(e);
+			OnStateRefresh();
+		}
+
+		internal void OnDialogPageChanged(CyDialogPage page, CyDialogPageContainer sender, CyPageSelectionEventArgs psea) {
+			OnPageSelectionChanged(page, sender, psea);
+		}
+
+		/// <summary>
+		/// Sizes the page container to its largest page and the dialog around it and its buttons.
+		/// </summary>
+		internal void PageControl_AdjustLayout() {
+			CyDialogPageContainer container = this.PageContainer;
+			if(container == null) return;
+			container.PageControl_AdjustLayout();
+			Size size = container.Size;
+			this.ClientSize = new Size(size.Width + this.ControlBarWidth, Math.Max(size.Height, this.minimumDialogHeight));
+		}
+
+		protected override void CyBaseDialog_Load(object sender, EventArgs e) {
+			base.CyBaseDialog_Load(sender, e);
+			PageControl_AdjustLayout();
+		}
+		#endregion
 
 		#region Member variables
 		private readonly System.ComponentModel.IContainer components;

@@ -397,7 +397,7 @@ namespace Torvolio.CyGUI.Base
 					{
 						cdd.CopyValuesFrom(arlDataObjects[index] as CyDialogData);
 
-						cdd.OnChanged();
+						cdd.UpdateDialogData();
 					}
 				}
 			}
@@ -759,7 +759,7 @@ namespace Torvolio.CyGUI.Base
                         {
                             cdd.CopyValuesFrom(ifinishingEventArgs.DataList[index] as CyDialogData);
 
-                            cdd.OnChanged();
+                            cdd.UpdateDialogData();
                         }
                     }
                 }
@@ -1064,6 +1064,9 @@ namespace Torvolio.CyGUI.Base
 			}
 			// disable back button on first page
 			this.btnBack.Enabled = (this.currentPageIndex != 0);
+			// Only Finish closes a modal wizard; Next on an earlier page moves on. (Mono reports
+			// such a close as UserClosing, so OnWizardClosing would not hold the wizard open.)
+			this.btnNext.DialogResult = (LastPageActive && !this.blockClosing) ? DialogResult.OK : DialogResult.None;
 		}
 
 		#endregion // Helper Methods

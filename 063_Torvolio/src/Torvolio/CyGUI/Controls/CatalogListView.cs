@@ -32,7 +32,7 @@ namespace Torvolio.CyGUI.Controls
 		private IFileTypeDescriptionList fCurrentFilterList;
 		private ImageDatabase fImageDatabase;
 		private readonly FileSystemFolder fRootFolder = new FileSystemFolder();
-		private ViewerImageList fTempImageList;
+		private CyImageObserver fTempImageList;
 
 		private ImageList fSmallImageList;
 		private ImageList fLargeImageList;
@@ -812,7 +812,7 @@ namespace Torvolio.CyGUI.Controls
 			this.catalogImageCache = null;
 
 			// Create viewer
-			this.fTempImageList = new ViewerImageList(this);
+			this.fTempImageList = new CyImageObserver(this);
 		}
 
 		/// <summary>

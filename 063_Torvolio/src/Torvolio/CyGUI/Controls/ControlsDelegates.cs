@@ -1,10 +1,5 @@
 namespace Torvolio.CyGUI.Controls
 {
-	/// <summary>
-	/// Single clicks and double clicks share the same args type.
-	/// </summary>
-	public delegate void CarouselItemClicked(object sender, CarouselItemClickedEventArgs e);
-	public delegate void CarouselItemDoubleClicked(object sender, CarouselItemClickedEventArgs e);
 	public delegate void CatalogItemEventHandler(object sender, CatalogItemEventArgs e);
 	public delegate void CatalogPathEventHandler(object sender, CatalogPathEventArgs e);
 	public delegate void FileChangedEventHandler(object sender, FileChangedEventArgs e);

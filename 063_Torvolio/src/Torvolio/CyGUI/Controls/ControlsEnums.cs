@@ -93,7 +93,8 @@ namespace Torvolio.CyGUI.Controls
 	{
 		File,
 		Folder,
-		SpecialFolder
+		SpecialFolder,
+		None
 	}
 
 	/// <summary>

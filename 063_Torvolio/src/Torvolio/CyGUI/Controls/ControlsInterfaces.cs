@@ -36,12 +36,4 @@ namespace Torvolio.CyGUI.Controls
 		byte[] PdfData { get; set; }
 	}
 
-
-	/// <summary>
-	/// T is the type of the key that identifies the object.
-	/// </summary>
-	public interface IUniqueObject<T>
-	{
-		T Identifier { get; }
-	}
 }

@@ -10,7 +10,6 @@ namespace Torvolio.CyGUI.Controls
 	/// <summary>
 	/// Method that handles a <see cref="PenWidthComboBox.PenWidthChanged"/> event.
 	/// </summary>
-	public delegate void PenWidthChangedEventHandler(object sender, PenWidthChangedEventArgs e);
 	
 	#endregion Events (PenWidthChangedEventHandler)
 

@@ -7,7 +7,6 @@ using System.Drawing.Drawing2D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyVisu.Files;
-using Torvolio.CyMath.Geometry;
 
 namespace Torvolio.CyGUI.Controls
 {

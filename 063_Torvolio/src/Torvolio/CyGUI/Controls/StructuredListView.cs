@@ -311,11 +311,11 @@ namespace Torvolio.CyGUI.Controls
 		public void EnableDoubleBuffering()
 		{
 			// Set the value of the double-buffering style bit to true.
-			int flags									= CyUtil.Win32.User32Api.SendMessage( this.Handle, LVM_GETEXTENDEDLISTVIEWSTYLE, 0, 0 );
+			int flags									= Torvolio.PrilaZo.Win32.User32Api.SendMessage( this.Handle, LVM_GETEXTENDEDLISTVIEWSTYLE, 0, 0 );
 			// Reads the current extended style first so that setting double buffering keeps the
 			// other flags.
 			flags										|= LVS_EX_DOUBLEBUFFER;
-			CyUtil.Win32.User32Api.SendMessage( this.Handle, LVM_SETEXTENDEDLISTVIEWSTYLE, 0, flags );
+			Torvolio.PrilaZo.Win32.User32Api.SendMessage( this.Handle, LVM_SETEXTENDEDLISTVIEWSTYLE, 0, flags );
 		}
 
 		/// <summary>
@@ -812,7 +812,7 @@ namespace Torvolio.CyGUI.Controls
 		private Image previewImage					= null;
 		private string previewName					= string.Empty;
 		private string previewDescription			= string.Empty;
-		private CyUtil.IO.ILoaderPreviewProvider previewProvider					= null;
+		private Torvolio.PrilaZo.IO.ILoaderPreviewProvider previewProvider					= null;
 
 		public const string LevelUpText				= "..";
 
@@ -853,7 +853,7 @@ namespace Torvolio.CyGUI.Controls
 		{
 			if ( data == null )
 			{
-				throw new CyUtil.BaseArgumentNullException( "data" );
+				throw new Torvolio.PrilaZo.BaseArgumentNullException( "data" );
 			}
 
 			this.Text									= data.ToString();
@@ -961,7 +961,7 @@ namespace Torvolio.CyGUI.Controls
 		/// Gets or sets the preview provider of this item. If this value is not null then the image 
 		/// of this item will be created from the preview provider immediately.
 		/// </summary>
-		public CyUtil.IO.ILoaderPreviewProvider PreviewProvider
+		public Torvolio.PrilaZo.IO.ILoaderPreviewProvider PreviewProvider
 		{
 			get{ return this.previewProvider; }
 			set{ this.previewProvider = value; }
@@ -1153,7 +1153,7 @@ namespace Torvolio.CyGUI.Controls
 			// A non-StructuredListViewItem throws at the cast above, before this check.
 			if ( ( item1 == null ) || ( item2 == null ) )
 			{
-				throw new CyUtil.BaseArgumentException( "CompareTo: 'object' is not a 'StructuredListViewItem'." );
+				throw new Torvolio.PrilaZo.BaseArgumentException( "CompareTo: 'object' is not a 'StructuredListViewItem'." );
 			}
 
 			if ( item1.HasChildren != item2.HasChildren )

@@ -10,9 +10,9 @@ using Torvolio.CyGUI.Resources;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Collection;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.Serialization;
+using Util = Torvolio.CyMath.Util;
 
 namespace Torvolio.CyGUI.Drawing
 {

@@ -7,21 +7,17 @@ using System.Drawing;
 using System.Drawing.Design;
 
 using Infragistics.Win;
-using Infragistics.Win.UltraWinColorPicker;
 using Infragistics.Win.UltraWinEditors;
 using Infragistics.Win.Misc;
 
-using Torvolio.CyCore;
+using Torvolio.WelneRel.Controls;
 
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Controls.ColorSelection;
 using Torvolio.CyGUI.Base;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Extensions;
-using Torvolio.PrilaZo.Interfaces;
 using Torvolio.PrilaZo.IO;
-using Torvolio.PrilaZo.MultiLanguageSupport;
 
 namespace Torvolio.CyGUI.Drawing
 {
@@ -96,7 +92,7 @@ namespace Torvolio.CyGUI.Drawing
         private void picPreview_Click(object sender, EventArgs e)
         {
             // preset open dialog with last picked image path
-            CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.BitmapFile);
+            CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Image);
             // The chooser is preset only with a path that exists on disk. An empty, stale or
             // relative path that does not resolve from the working directory is ignored.
             if(!String.IsNullOrEmpty(pickImage.Path) && System.IO.File.Exists(pickImage.Path))
@@ -108,7 +104,7 @@ namespace Torvolio.CyGUI.Drawing
             {
                 // The path is stored relative to the default bitmap locations when GetRelativePath
                 // returns one; otherwise the absolute chosen path is kept.
-                System.String path = IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.GetRelativePath(dlg.ChosenFile);
+                System.String path = IOManager.IORegistry[CyFileType.Image].DefaultPaths.GetRelativePath(dlg.ChosenFile);
                 pickImage.Path = path != null ? path : dlg.ChosenFile;
 
                 // data will be updated through pickImage.PathChanged()
@@ -331,7 +327,7 @@ namespace Torvolio.CyGUI.Drawing
             this.lblBackColor = new System.Windows.Forms.Label();
             this.lblFillColor = new System.Windows.Forms.Label();
             this.grpImage = new System.Windows.Forms.GroupBox();
-            this.pickImage = new Torvolio.CyGUI.Controls.FilePicker();
+            this.pickImage = new Torvolio.WelneRel.Controls.FilePicker();
             this.lblPath = new System.Windows.Forms.Label();
             this.chkStoreImagePath = new System.Windows.Forms.CheckBox();
             this.picPreview = new System.Windows.Forms.PictureBox();
@@ -447,7 +443,7 @@ namespace Torvolio.CyGUI.Drawing
             // 
             // pickImage
             // 
-            this.pickImage.FileType = Torvolio.PrilaZo.IO.CyFileType.BitmapFile;
+            this.pickImage.FileType = Torvolio.PrilaZo.IO.CyFileType.Image;
             resources.ApplyResources(this.pickImage, "pickImage");
             this.pickImage.Name = "pickImage";
             this.pickImage.PathChanged += new System.EventHandler(this.pickImage_PathChanged);

@@ -13,12 +13,10 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Controls.ColorSelection;
 using Torvolio.CyGUI.Resources;
-using Torvolio.CyGUI.Resources.Images;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinEditors;
-using Torvolio.PrilaZo.Localization;
 #endregion
 
 /// <summary>

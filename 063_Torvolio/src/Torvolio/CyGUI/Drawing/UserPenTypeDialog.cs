@@ -263,8 +263,8 @@ namespace Torvolio.CyGUI.Drawing
                             newArray[i] = _lineData.UserFixedLinePattern[i];
                         }
                     }
-                    newArray[newArray.Length - 2] = dlg.cdm;
-                    newArray[newArray.Length - 1] = dlg.cdn;
+                    newArray[newArray.Length - 2] = dlg.Length;
+                    newArray[newArray.Length - 1] = dlg.Distance;
                     if (_lineData != null) _lineData.UserFixedLinePattern = newArray;
                     chkFixedSementLength.Enabled = false;
                     DrawFixedLength();
@@ -281,8 +281,8 @@ namespace Torvolio.CyGUI.Drawing
                             newArray[i] = _lineData.UserLinePattern[i];
                         }
                     }
-                    newArray[newArray.Length - 2] = dlg.cdk;
-                    newArray[newArray.Length - 1] = dlg.cdl;
+                    newArray[newArray.Length - 2] = dlg.Length;
+                    newArray[newArray.Length - 1] = dlg.Distance;
                     if (_lineData != null) _lineData.UserLinePattern = newArray;
                     chkFixedSementLength.Enabled = false;
                     DrawPattern();
@@ -332,14 +332,14 @@ namespace Torvolio.CyGUI.Drawing
                 Int32.TryParse(item.SubItems[1].Name, out int dis);           
                 Int32.TryParse(item.SubItems[2].Name, out int bnd);
                 SegmentDistanceDialog dlg = new SegmentDistanceDialog();
-                dlg.cdm = dis / 1000.0;
-                dlg.cdn = bnd / 1000.0;
+                dlg.Length = dis / 1000.0;
+                dlg.Distance = bnd / 1000.0;
                 if (dlg.ShowDialog(this) == DialogResult.OK)
                 {
                     // Only the first checked row is changed. Its list index times 2 is where its
                     // pair starts in the pattern.
-                    _lineData.UserFixedLinePattern[listViewSegments.CheckedItems[0].Index * 2] = dlg.cdm;
-                    _lineData.UserFixedLinePattern[listViewSegments.CheckedItems[0].Index * 2 + 1] = dlg.cdn;
+                    _lineData.UserFixedLinePattern[listViewSegments.CheckedItems[0].Index * 2] = dlg.Length;
+                    _lineData.UserFixedLinePattern[listViewSegments.CheckedItems[0].Index * 2 + 1] = dlg.Distance;
                     DrawFixedLength();           
                 }
                 
@@ -350,13 +350,13 @@ namespace Torvolio.CyGUI.Drawing
                 Int32.TryParse(item.SubItems[1].Text, out int dis);
                 Int32.TryParse(item.SubItems[2].Text, out int bnd);
                 SegmentDialog dlg = new SegmentDialog();
-                dlg.cdk = dis;
-                dlg.cdl = bnd;
+                dlg.Length = dis;
+                dlg.Distance = bnd;
                 dlg.Text = listViewSegments.CheckedItems[0].Text;
                 if (dlg.ShowDialog(this) == DialogResult.OK)
                 {
-                    _lineData.UserLinePattern[listViewSegments.CheckedItems[0].Index * 2] = dlg.cdk;
-                    _lineData.UserLinePattern[listViewSegments.CheckedItems[0].Index * 2 + 1] = dlg.cdl;
+                    _lineData.UserLinePattern[listViewSegments.CheckedItems[0].Index * 2] = dlg.Length;
+                    _lineData.UserLinePattern[listViewSegments.CheckedItems[0].Index * 2 + 1] = dlg.Distance;
                     DrawPattern();
                 }
 

@@ -154,7 +154,7 @@ namespace Torvolio.CyGUI.Sketches
             }
             catch (Exception e)
             {
-                Logging.Log(this, nameof(GetBox), e);
+                Logging.Log(this, nameof(GetBox), e, LoggingType.Error);
                 return null;
             }
         }

@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
-using Torvolio.CyMath.ComputationalGeometry;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
@@ -115,7 +114,7 @@ namespace Torvolio.CyGUI.Sketches
             }
             catch (Exception e)
             {
-                Logging.Log(this, "GetBBox", e);
+                Logging.Log(this, "GetBBox", e, LoggingType.Error);
                 return null;
             }
         }

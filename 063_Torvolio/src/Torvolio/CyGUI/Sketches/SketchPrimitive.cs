@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
-using Torvolio.CyMath.ComputationalGeometry;
 using Torvolio.CyMath.Geo2D;
 
 namespace Torvolio.CyGUI.Sketches

@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.Drawing;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
@@ -364,7 +365,7 @@ namespace Torvolio.CyGUI.Sketches
             }
             catch (Exception e)
             {
-                Logging.Log(this, nameof(Redraw), e);
+                Logging.Log(this, nameof(Redraw), e, LoggingType.Error);
             }
         }
 

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using Torvolio.PrilaZo;
+using ResourceHelper = Torvolio.CyGUI.ResourceHelper;
 
 namespace Torvolio.WelneRel.Controls
 {

@@ -5,6 +5,8 @@ using System.Drawing;
 using System.ComponentModel;
 
 using Torvolio.PrilaZo.IO;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Controls;
 
 namespace Torvolio.WelneRel.Controls
 {
@@ -37,9 +39,9 @@ namespace Torvolio.WelneRel.Controls
 
         /// <summary>
         /// Initializes a new instance of the <see cref="FilePicker"/> class
-        /// with CyFileType.Undefined.
+        /// with CyFileType.Any.
         /// </summary>
-        public FilePicker() : this(CyFileType.Undefined)
+        public FilePicker() : this(CyFileType.Any)
         {
         }
 
@@ -110,7 +112,7 @@ namespace Torvolio.WelneRel.Controls
         [Description("The 'CyFileType' to choose by this control.")]
         [Category("FilePicker")]
         [Browsable(true)]
-        [DefaultValue(CyFileType.Undefined)]
+        [DefaultValue(CyFileType.Any)]
         public CyFileType FileType
         {
             get { return this.fileType; }

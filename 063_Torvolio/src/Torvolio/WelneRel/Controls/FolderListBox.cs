@@ -4,6 +4,8 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.ComponentModel;
 using Torvolio.PrilaZo.IO;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Controls;
 
 namespace Torvolio.WelneRel.Controls
 {

@@ -7,7 +7,7 @@ using System.Drawing.Drawing2D;
 using Torvolio.PrilaZo.Win32;
 using System.Security.Permissions;
 
-namespace Torvolio.CyGUI.Controls
+namespace Torvolio.WelneRel.Controls
 {
     /// <summary>
     /// Draws one of four state bitmaps unscaled at 0,0, or nothing when that bitmap is null. It can

@@ -1,0 +1,60 @@
+using System;
+using System.Windows.Forms;
+
+namespace Torvolio.CyGUI.Controls
+{
+	/// <summary>
+	/// The drop-down window of a DropDownSplitButton: a tool strip drop-down that hosts one control
+	/// (an editor, a list, a tree) in its full size.
+	/// </summary>
+	public class DropDownControlContainer : ToolStripDropDown
+	{
+		private readonly Control control;
+		private readonly ToolStripControlHost host;
+
+		public DropDownControlContainer(Control control)
+		{
+			if (control == null)
+				throw new ArgumentNullException("control");
+			this.control = control;
+			AutoSize = false;
+			Padding = Padding.Empty;
+			Margin = Padding.Empty;
+			host = new ToolStripControlHost(control);
+			host.AutoSize = false;
+			host.Padding = Padding.Empty;
+			host.Margin = Padding.Empty;
+			host.Size = control.Size;
+			Size = control.Size;
+			Items.Add(host);
+			control.SizeChanged += new EventHandler(OnControlSizeChanged);
+		}
+
+		/// <summary>
+		/// The hosted control.
+		/// </summary>
+		public Control Control
+		{
+			get { return control; }
+		}
+
+		private void OnControlSizeChanged(object sender, EventArgs e)
+		{
+			host.Size = control.Size;
+			Size = control.Size;
+		}
+
+		protected override void OnOpened(EventArgs e)
+		{
+			control.Focus();
+			base.OnOpened(e);
+		}
+
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+				control.SizeChanged -= new EventHandler(OnControlSizeChanged);
+			base.Dispose(disposing);
+		}
+	}
+}
