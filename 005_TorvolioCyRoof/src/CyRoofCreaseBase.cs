@@ -291,6 +291,21 @@ namespace Torvolio.CyRoof
       return lReturnExpression;
     }
 
+    /// <summary>
+    /// A copy of the crease (of the same kind) with its values, holes and extern surfaces; its
+    /// computed surfaces are not copied, and it belongs to no section until added to one.
+    /// </summary>
+    public virtual CyRoofCreaseBase Clone()
+    {
+      CyRoofCreaseBase lClone = (CyRoofCreaseBase) MemberwiseClone();
+      lClone.mRoofSurfaces = new ArrayList();
+      lClone.mRoofHoles = new ArrayList();
+      lClone.mExternSurfaces = null;
+      lClone.mParentSection = null;
+      CopyValues(lClone,this);
+      return lClone;
+    }
+
     public void AddRoofHole(Poly2 poly2)
     {
       mRoofHoles.Add(poly2);

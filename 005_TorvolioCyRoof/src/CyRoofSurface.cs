@@ -2,7 +2,6 @@ using System.Reflection;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyNcStruct.DS;
 
 
 namespace Torvolio.CyRoof
@@ -75,6 +74,28 @@ namespace Torvolio.CyRoof
     {
       get{return mRungIndex;}
       set{mRungIndex=value;}
+    }
+
+    /// <summary>
+    /// A copy of the outline (the edge points with their infos), the holes, rungs and indices; the
+    /// copy belongs to the same crease.
+    /// </summary>
+    public override object Clone()
+    {
+      CyRoofSurface lClone = new CyRoofSurface();
+      foreach (Vector3 lPoint in Points)
+      {
+        lClone.Points.Add((Vector3) lPoint.Clone());
+      }
+      lClone.Closed = Closed;
+      lClone.Tag = Tag;
+      lClone.externalIndex = externalIndex;
+      lClone.mParentCrease = mParentCrease;
+      lClone.mParentSurface = mParentSurface;
+      lClone.mRungIndex = mRungIndex;
+      lClone.holes = holes == null ? null : (Poly3List) holes.Clone();
+      lClone.rungs = rungs == null ? null : (Poly3List) rungs.Clone();
+      return lClone;
     }
 
     void SetParentSurface(CyRoofSurface parentSurface)

@@ -4,7 +4,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.DS;
 
 namespace Torvolio.CyRoof
 {

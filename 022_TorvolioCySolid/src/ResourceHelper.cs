@@ -4,6 +4,7 @@ using System.Reflection;
 using System.Resources;
 
 using Torvolio.PrilaZo.Globalization;
+using IResourceReader = Torvolio.PrilaZo.Globalization.IResourceReader;
 
 namespace Torvolio.CySolid
 {

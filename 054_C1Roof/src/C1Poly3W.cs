@@ -1,8 +1,8 @@
 using System;
 using System.Reflection;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyMath.Geo3D;
 
-using Brivelin.CyMath.Collections;
+using Torvolio.CyMath.Collections;
 
 namespace C1Roof
 {

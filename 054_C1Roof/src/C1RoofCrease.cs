@@ -1,6 +1,6 @@
-using Brivelin.CyMath.Geo2D;
+using Torvolio.CyMath.Geo2D;
 
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
 namespace C1Roof
 {

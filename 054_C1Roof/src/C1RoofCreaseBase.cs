@@ -46,6 +46,21 @@ namespace C1Roof
         }
 
         //// Methoden
+        /// <summary>
+        /// A copy of the crease (of the same kind) with its values, openings and extern surfaces;
+        /// its computed surfaces are not copied, and it belongs to no section until added to one.
+        /// </summary>
+        public virtual C1RoofCreaseBase Clone()
+        {
+            C1RoofCreaseBase clone = (C1RoofCreaseBase) this.MemberwiseClone();
+            clone.mRoofSurfaces = new System.Collections.ArrayList();
+            clone.mRoofOpenings = new System.Collections.ArrayList();
+            clone.mExternSurfaces = null;
+            clone.mParentSection = null;
+            CopyValues(clone, this);
+            return clone;
+        }
+
         protected static void CopyValues(C1RoofCreaseBase a, C1RoofCreaseBase b)
         {
             System.Collections.ArrayList openings;

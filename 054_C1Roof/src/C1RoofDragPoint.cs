@@ -1,6 +1,6 @@
 using System.Reflection;
 
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
 namespace C1Roof
 {

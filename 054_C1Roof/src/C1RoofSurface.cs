@@ -18,6 +18,28 @@ namespace C1Roof
         private int mRungIndex;
 
         //// Methoden
+        /// <summary>
+        /// A copy of the outline (the edge points with their infos), the holes, rungs and indices;
+        /// the copy belongs to the same crease.
+        /// </summary>
+        public override object Clone()
+        {
+            C1RoofSurface clone = new C1RoofSurface();
+            foreach (Brivelin.CyMath.Vector3 point in this.Points)
+            {
+                clone.Points.Add((Brivelin.CyMath.Vector3) point.Clone());
+            }
+            clone.Closed = this.Closed;
+            clone.Tag = this.Tag;
+            clone.externalIndex = this.externalIndex;
+            clone.mParentCrease = this.mParentCrease;
+            clone.mParentSurface = this.mParentSurface;
+            clone.mRungIndex = this.mRungIndex;
+            clone.holes = this.holes == null ? null : (Brivelin.CyMath.Collections.Poly3List) this.holes.Clone();
+            clone.rungs = this.rungs == null ? null : (Brivelin.CyMath.Collections.Poly3List) this.rungs.Clone();
+            return clone;
+        }
+
         private void SetParentSurface(C1RoofSurface parentSurface)
         {
             this.mParentSurface = parentSurface;

@@ -1,9 +1,9 @@
 using System;
 using System.Runtime.InteropServices;
 
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
-using Brivelin.CyMath.Collections;
+using Torvolio.CyMath.Collections;
 
 namespace C1Roof
 {

@@ -18,6 +18,7 @@ namespace Torvolio.CyMath
     Vector2 intersection2;
     Vector3 intersection3;
     Line3 intersectionLine;
+    object tag;
 
     #endregion // FIELDS
 
@@ -81,6 +82,19 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
+    /// True when there is an intersection point and it lies on both segments (ends included).
+    /// </summary>
+    public bool IsIntersectingAndOnBothElements
+    {
+      get
+      {
+        return isIntersecting && intersectionLine == null
+          && lambdaA >= -Util.Epsilon && lambdaA <= 1.0 + Util.Epsilon
+          && lambdaB >= -Util.Epsilon && lambdaB <= 1.0 + Util.Epsilon;
+      }
+    }
+
+    /// <summary>
     /// 2D intersection point, null when there is none (or the result is 3D).
     /// </summary>
     public Vector2 Intersection2
@@ -102,6 +116,15 @@ namespace Torvolio.CyMath
     public double Distance
     {
       get { return lambdaA; }
+    }
+
+    /// <summary>
+    /// Object the caller ties to the result (e.g. the polygon that was hit).
+    /// </summary>
+    public object Tag
+    {
+      get { return tag; }
+      set { tag = value; }
     }
 
     /// <summary>

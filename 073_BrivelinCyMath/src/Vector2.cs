@@ -395,6 +395,14 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
+    /// Moved copy.
+    /// </summary>
+    public Vector2 Translated(Vector2 offset)
+    {
+      return new Vector2(x + offset.x, y + offset.y);
+    }
+
+    /// <summary>
     /// Point halfway between this point and v.
     /// </summary>
     public Vector2 MidPoint(Vector2 v)
@@ -629,11 +637,24 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Checks if point p lies within tolerance of the infinite line through a and b.
+    /// Checks if point p lies within tolerance of the segment a-b (ends included).
     /// </summary>
     public static bool IsPointOnLine(Vector2 p, Vector2 a, Vector2 b, double tolerance)
     {
-      return DistancePointLine(p, a, b) <= tolerance;
+      double lambda = CalcLambdaPlumb(p, a, b);
+      Vector2 nearest = lambda <= 0.0 ? a : lambda >= 1.0 ? b : a + (b - a) * lambda;
+      return p.GetDistanceTo(nearest) <= tolerance;
+    }
+
+    /// <summary>
+    /// Foot of the perpendicular from p on the infinite line through a and b; null when a and b
+    /// coincide (no line).
+    /// </summary>
+    public static Vector2 SounderPoint(Vector2 p, Vector2 a, Vector2 b)
+    {
+      if (a.x == b.x && a.y == b.y)
+        return null;
+      return a + (b - a) * CalcLambdaPlumb(p, a, b);
     }
 
     /// <summary>

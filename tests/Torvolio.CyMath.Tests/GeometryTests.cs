@@ -70,6 +70,15 @@ namespace Torvolio.CyMath.Tests
     }
 
     [Theory]
+    [InlineData(1.0, 0.00005, true)]
+    [InlineData(2.0, 0.0, true)]
+    [InlineData(3.0, 0.0, false)]
+    public void PointIsOnTheSegmentOnlyBetweenItsEnds(double x, double y, bool expected)
+    {
+      Assert.Equal(expected, Vector2.IsPointOnLine(new Vector2(x, y), new Vector2(0, 0), new Vector2(2, 0), 0.0001));
+    }
+
+    [Theory]
     [InlineData(true, 4.0, Util.WindingRule.CounterClockwise)]
     [InlineData(false, -4.0, Util.WindingRule.Clockwise)]
     public void PolygonAreaAndOrientation(bool counterClockwise, double signedArea, Util.WindingRule winding)
@@ -90,6 +99,34 @@ namespace Torvolio.CyMath.Tests
       Assert.True(p.Inflate(0.5));
       Assert.Equal(9.0, p.Area, 6);
       Assert.True(p.GetBBox().min.NearEqual(new Vector2(-0.5, -0.5)));
+    }
+
+    [Fact]
+    public void PathOutlineLiesAtItsOriginAndScalesAroundIt()
+    {
+      Path2 path = new Path2();
+      path.Origin.Set(-1, -0.5);
+      path.AddEllipse(1, 0.5);
+      Assert.True(path.GetBBox().GetCenter().NearEqual(new Vector2(0, 0)));
+      path.ScaleTo(4, 2);
+      Assert.True(path.GetBBox().min.NearEqual(new Vector2(-1, -0.5)));
+      Assert.Equal(4.0, path.GetBBox().Width, 9);
+    }
+
+    [Theory]
+    [InlineData(ArchType.Semi)]
+    [InlineData(ArchType.Segmental)]
+    [InlineData(ArchType.Pointed)]
+    public void ArchOutlineFillsItsBoxAndKeepsItsRiseInside(ArchType type)
+    {
+      ShapeArch arch = new ShapeArch();
+      arch.Type = type;
+      arch.ArchRiseTop = 3.0;
+      arch.Compute(new Vector2(0, 0), new Vector2(2, 2));
+      Assert.Equal(2.0, arch.ArchRiseTop, 9);
+      BBox2 box = arch.Contour.GetBBox();
+      Assert.True(box.min.NearEqual(new Vector2(0, 0)) && box.max.NearEqual(new Vector2(2, 2)));
+      Assert.True(arch.Contour.SignedArea > 0.0 && arch.Contour.Area < 4.0);
     }
 
     [Fact]

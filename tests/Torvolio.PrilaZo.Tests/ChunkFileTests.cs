@@ -49,6 +49,29 @@ namespace Torvolio.PrilaZo.Tests
         }
 
         [Fact]
+        public void FolderNameAndImageReadBackFromThePathFileOnly()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".path");
+            try
+            {
+                using (PathFile pathFile = new PathFile("Chairs", new System.Drawing.Bitmap(3, 2)))
+                    Assert.True(pathFile.Write(file));
+                using (PreviewInfo info = PathFile.CreatePreviewInfo(file))
+                {
+                    Assert.Equal("Chairs", info.Name);
+                    Assert.Equal(3, info.Image.Width);
+                }
+
+                File.WriteAllBytes(file, WriteFile(false));
+                Assert.Null(PathFile.CreatePreviewInfo(file));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
         public void Crc32OfTheCheckStringIsTheStandardValue()
         {
             byte[] check = Encoding.ASCII.GetBytes("123456789");

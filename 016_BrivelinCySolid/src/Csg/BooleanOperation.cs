@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CySolid.Csg
+namespace Torvolio.CySolid.Csg
 {
 	/// <summary>
 	/// Type of boolean operation.

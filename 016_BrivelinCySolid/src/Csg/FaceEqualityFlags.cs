@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CySolid.Csg
+namespace Torvolio.CySolid.Csg
 {
 	/// <summary>
 	/// Flags to indicate how two face equality should be tested.

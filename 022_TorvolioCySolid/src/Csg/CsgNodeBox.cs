@@ -2,7 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using System.Collections.Generic;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Std;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
@@ -189,7 +188,7 @@ namespace Torvolio.CySolid.Csg
 			solidInfo = new CsgSolidInfo(box, this);
 			solidInfo.RecalcTexcoords();
 			solidInfo.TransformToFinal();
-			solidInfo._UpdateBoundingCubeAndPlane();
+			solidInfo.GetVisualizationObjectInternal();
 
 			box.Transform(transformation);
 			return box;
@@ -279,18 +278,18 @@ namespace Torvolio.CySolid.Csg
 		/// <summary>
 		/// Cap materials are added without duplicates, so the list stays a set of ids in use.
 		/// </summary>
-		internal override void FillMatIdsList(List<int> matIds)
+		internal override void CollectUsedMaterialIndices(List<int> matIds)
 		{
-			base.FillMatIdsList(matIds);
+			base.CollectUsedMaterialIndices(matIds);
 			if (!matIds.Contains(topMatIndex))
 				matIds.Add(topMatIndex);
 			if (!matIds.Contains(bottomMatIndex))
 				matIds.Add(bottomMatIndex);
 		}
 
-		internal override void FixIds(int shiftCount)
+		internal override void FixMaterialIndices(int shiftCount)
 		{
-			base.FixIds(shiftCount);
+			base.FixMaterialIndices(shiftCount);
 			topMatIndex += shiftCount;
 			bottomMatIndex += shiftCount;
 		}
@@ -299,9 +298,9 @@ namespace Torvolio.CySolid.Csg
 		/// newIds and replaceIds are parallel lists; an id with no match, or one with no
 		/// counterpart in replaceIds, is left unchanged.
 		/// </summary>
-		internal override void FixIds(List<int> newIds, List<int> replaceIds)
+		internal override void FixMaterialIndices(List<int> newIds, List<int> replaceIds)
 		{
-			base.FixIds(newIds, replaceIds);
+			base.FixMaterialIndices(newIds, replaceIds);
 			int topIndex = newIds.IndexOf(topMatIndex);
 			if (topIndex >= 0 && topIndex < replaceIds.Count)
 				topMatIndex = replaceIds[topIndex];
@@ -310,9 +309,9 @@ namespace Torvolio.CySolid.Csg
 				bottomMatIndex = replaceIds[bottomIndex];
 		}
 
-		internal override void FixIds(int id, int newId)
+		internal override void FixMaterialIndices(int id, int newId)
 		{
-			base.FixIds(id, newId);
+			base.FixMaterialIndices(id, newId);
 			topMatIndex = AdjustMaterialIndex(topMatIndex, id, newId);
 			bottomMatIndex = AdjustMaterialIndex(bottomMatIndex, id, newId);
 		}

@@ -3,7 +3,6 @@ using System.Runtime.Serialization;
 using System.Collections.Generic;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Std;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
@@ -36,7 +35,7 @@ namespace Torvolio.CySolid.Csg
 		public CsgNodeCone(CsgTreeNode parentNode)
 			: base(parentNode)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Cylindric);
+			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
 			name = ResourceHelper.GetString("strCone");
 			bottomRadius = _DEF_BOTTOM_RADIUS_;
 			topRadius = _DEF_TOP_RADIUS_;
@@ -63,7 +62,7 @@ namespace Torvolio.CySolid.Csg
 		protected CsgNodeCone(SerializationInfo info, StreamingContext context)
 			: base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Cylindric);
+			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
 			
 			bottomRadius = info.GetDouble("bottomRadius");
 			topRadius = info.GetDouble("topRadius");
@@ -224,7 +223,7 @@ namespace Torvolio.CySolid.Csg
 				solidInfo.RecalcNormals();
 
 			solidInfo.TransformToFinal();
-			solidInfo._UpdateBoundingCubeAndPlane();
+			solidInfo.GetVisualizationObjectInternal();
 			
 			cone.Transform(transformation);
 			return cone;
@@ -317,25 +316,25 @@ namespace Torvolio.CySolid.Csg
 
 		#region Fixing IDs
 
-		internal override void FillMatIdsList(List<int> matIds)
+		internal override void CollectUsedMaterialIndices(List<int> matIds)
 		{
-			base.FillMatIdsList(matIds);
+			base.CollectUsedMaterialIndices(matIds);
 			if (!matIds.Contains(topMatIndex))
 				matIds.Add(topMatIndex);
 			if (!matIds.Contains(bottomMatIndex))
 				matIds.Add(bottomMatIndex);
 		}
 
-		internal override void FixIds(int shiftCount)
+		internal override void FixMaterialIndices(int shiftCount)
 		{
-			base.FixIds(shiftCount);
+			base.FixMaterialIndices(shiftCount);
 			topMatIndex += shiftCount;
 			bottomMatIndex += shiftCount;
 		}
 
-		internal override void FixIds(List<int> newIds, List<int> replaceIds)
+		internal override void FixMaterialIndices(List<int> newIds, List<int> replaceIds)
 		{
-			base.FixIds(newIds, replaceIds);
+			base.FixMaterialIndices(newIds, replaceIds);
 			int topIndex = newIds.IndexOf(topMatIndex);
 			if (topIndex >= 0 && topIndex < replaceIds.Count)
 				topMatIndex = replaceIds[topIndex];
@@ -344,9 +343,9 @@ namespace Torvolio.CySolid.Csg
 				bottomMatIndex = replaceIds[bottomIndex];
 		}
 
-		internal override void FixIds(int id, int newId)
+		internal override void FixMaterialIndices(int id, int newId)
 		{
-			base.FixIds(id, newId);
+			base.FixMaterialIndices(id, newId);
 			topMatIndex = AdjustMaterialIndex(topMatIndex, id, newId);
 			bottomMatIndex = AdjustMaterialIndex(bottomMatIndex, id, newId);
 		}

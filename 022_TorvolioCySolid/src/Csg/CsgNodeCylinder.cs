@@ -4,7 +4,6 @@ using System.Collections.Generic;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyVisu.UI;
 using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Collections;
@@ -42,7 +41,7 @@ namespace Torvolio.CySolid.Csg
 		{
 			// Texture mode is fixed per shape type and is neither serialized nor copied, so every
 			// constructor path must set it itself.
-			textureModeParams = new TextureModeParams(TextureMode.Cylindrical);
+			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
 			name = ResourceHelper.GetString("strCylinder");
 			_radius = _defaultRadius;
 			_height = _defaultHeight;
@@ -75,7 +74,7 @@ namespace Torvolio.CySolid.Csg
 		/// <exclude/>
 		protected CsgNodeCylinder(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Cylindrical);
+			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
 			_radius = info.GetDouble("radius");
 			_height = info.GetDouble("height");
 			_segments = info.GetInt32("segments");
@@ -218,7 +217,7 @@ namespace Torvolio.CySolid.Csg
 			solidInfo = new CsgSolidInfo(solid, this);
 			solidInfo.RecalcTexcoords();
 			solidInfo.TransformToFinal();
-			solidInfo.UpdateFaceParameters();
+			solidInfo.GetVisualizationObjectInternal();
 
 			// transform own solid
 			solid.Transform(transformation);

@@ -189,7 +189,7 @@ namespace Torvolio.CySolid.Csg
 			// frame.
 			this.solidInfo.RecalcNormals();
 			this.solidInfo.TransformToFinal();
-			this.solidInfo.RecalcFaceNormals();
+			this.solidInfo.RecalcNormals();
 			solid.Transform(transformation);
 
 			return solid;
@@ -279,9 +279,9 @@ namespace Torvolio.CySolid.Csg
 
 		#region Private methods
 
-		internal override void GetUsedIndices(List<int> indices)
+		internal override void CollectUsedMaterialIndices(List<int> indices)
 		{
-			base.GetUsedIndices(indices);
+			base.CollectUsedMaterialIndices(indices);
 
 			// Top and bottom indices are added only if absent, so the list stays free of
 			// duplicates.
@@ -292,16 +292,16 @@ namespace Torvolio.CySolid.Csg
 				indices.Add(botMatIndex);
 		}
 
-		internal override void AdjustIndices(int materialCount)
+		internal override void FixMaterialIndices(int materialCount)
 		{
-			base.AdjustIndices(materialCount);
+			base.FixMaterialIndices(materialCount);
 			topMatIndex += materialCount;
 			botMatIndex += materialCount;
 		}
 
-		internal override void AdjustIndices(List<int> sourceIndices, List<int> destIndices)
+		internal override void FixMaterialIndices(List<int> sourceIndices, List<int> destIndices)
 		{
-			base.AdjustIndices(sourceIndices, destIndices);
+			base.FixMaterialIndices(sourceIndices, destIndices);
 
 			int index = sourceIndices.IndexOf(topMatIndex);
 			if (index >= 0 && index < destIndices.Count)
@@ -312,9 +312,9 @@ namespace Torvolio.CySolid.Csg
 				botMatIndex = destIndices[index];
 		}
 
-		internal override void AdjustIndices(int removedIndex, int materialCount)
+		internal override void FixMaterialIndices(int removedIndex, int materialCount)
 		{
-			base.AdjustIndices(removedIndex, materialCount);
+			base.FixMaterialIndices(removedIndex, materialCount);
 			topMatIndex = AdjustMaterialIndex(topMatIndex, removedIndex, materialCount);
 			botMatIndex = AdjustMaterialIndex(botMatIndex, removedIndex, materialCount);
 		}

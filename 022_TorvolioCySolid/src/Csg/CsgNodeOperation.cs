@@ -4,7 +4,6 @@ using System.Collections.Generic;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyVisu.UI;
 using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Collections;
@@ -168,7 +167,7 @@ namespace Torvolio.CySolid.Csg
 				solidInfo.RecalcNormals();
 				solidInfo.TransformToFinal();
 				solidInfo.ComputeFaceParameters(absInfos, texTransformList);
-				solidInfo.UpdateFaceParameters();
+				solidInfo.GetVisualizationObjectInternal();
 			}
 			else
 			{

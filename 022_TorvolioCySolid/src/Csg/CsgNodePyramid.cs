@@ -239,7 +239,7 @@ namespace Torvolio.CySolid.Csg
 			// frame. Face normals are recomputed before the node transformation is applied.
 			this.solidInfo.RecalcTexcoords();
 			this.solidInfo.TransformToFinal();
-			this.solidInfo.RecalcFaceNormals();
+			this.solidInfo.RecalcNormals();
 			solid.Transform(transformation);
 
 			return solid;
@@ -331,23 +331,23 @@ namespace Torvolio.CySolid.Csg
 
 		#region Private methods
 
-		internal override void GetUsedIndices(List<int> indices)
+		internal override void CollectUsedMaterialIndices(List<int> indices)
 		{
-			base.GetUsedIndices(indices);
+			base.CollectUsedMaterialIndices(indices);
 
 			if (!indices.Contains(botMatIndex))
 				indices.Add(botMatIndex);
 		}
 
-		internal override void AdjustIndices(int materialCount)
+		internal override void FixMaterialIndices(int materialCount)
 		{
-			base.AdjustIndices(materialCount);
+			base.FixMaterialIndices(materialCount);
 			botMatIndex += materialCount;
 		}
 
-		internal override void AdjustIndices(List<int> sourceIndices, List<int> destIndices)
+		internal override void FixMaterialIndices(List<int> sourceIndices, List<int> destIndices)
 		{
-			base.AdjustIndices(sourceIndices, destIndices);
+			base.FixMaterialIndices(sourceIndices, destIndices);
 
 			// The bottom index is remapped by the same parallel-list rule as the side index.
 			int index = sourceIndices.IndexOf(botMatIndex);
@@ -355,9 +355,9 @@ namespace Torvolio.CySolid.Csg
 				botMatIndex = destIndices[index];
 		}
 
-		internal override void AdjustIndices(int removedIndex, int materialCount)
+		internal override void FixMaterialIndices(int removedIndex, int materialCount)
 		{
-			base.AdjustIndices(removedIndex, materialCount);
+			base.FixMaterialIndices(removedIndex, materialCount);
 			botMatIndex = AdjustMaterialIndex(botMatIndex, removedIndex, materialCount);
 		}
 

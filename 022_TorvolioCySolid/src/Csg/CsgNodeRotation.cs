@@ -189,7 +189,7 @@ namespace Torvolio.CySolid.Csg
 			this.solidInfo.RecalcNormals();
 			this.solidInfo.RecalcTexcoords();
 			this.solidInfo.TransformToFinal();
-			this.solidInfo.RecalcFaceNormals();
+			this.solidInfo.RecalcNormals();
 			solid.Transform(transformation);
 
 			return solid;

@@ -188,7 +188,7 @@ namespace Torvolio.CySolid.Csg
 		/// An index is added only if it is absent, so the list stays free of duplicates. Subclasses
 		/// add their extra face indices after this one.
 		/// </summary>
-		internal virtual void GetUsedIndices(List<int> indices)
+		internal virtual void CollectUsedMaterialIndices(List<int> indices)
 		{
 			if (!indices.Contains(matIndex))
 				indices.Add(matIndex);
@@ -198,7 +198,7 @@ namespace Torvolio.CySolid.Csg
 		/// Shifts the index past materials already in a list. For example, index 2 with
 		/// materialCount 5 becomes 7.
 		/// </summary>
-		internal virtual void AdjustIndices(int materialCount)
+		internal virtual void FixMaterialIndices(int materialCount)
 		{
 			matIndex += materialCount;
 		}
@@ -208,14 +208,14 @@ namespace Torvolio.CySolid.Csg
 		/// value in destIndices. If it is not found, or that position is out of range, the index is
 		/// left unchanged.
 		/// </summary>
-		internal virtual void AdjustIndices(List<int> sourceIndices, List<int> destIndices)
+		internal virtual void FixMaterialIndices(List<int> sourceIndices, List<int> destIndices)
 		{
 			int index = sourceIndices.IndexOf(matIndex);
 			if (index >= 0 && index < destIndices.Count)
 				matIndex = destIndices[index];
 		}
 
-		internal virtual void AdjustIndices(int removedIndex, int materialCount)
+		internal virtual void FixMaterialIndices(int removedIndex, int materialCount)
 		{
 			matIndex = AdjustMaterialIndex(matIndex, removedIndex, materialCount);
 		}

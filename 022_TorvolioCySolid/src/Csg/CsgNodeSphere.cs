@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.Serialization;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Std;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo.Configuration;
@@ -36,7 +35,7 @@ namespace Torvolio.CySolid.Csg
 		public CsgNodeSphere(CsgTreeNode parentNode)
 			: base(parentNode)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Radial);
+			textureModeParams = new TextureModeParams(TextureMode.Sphere);
 			name = ResourceHelper.GetString("strSphere");
 			radius = _DEF_RADIUS_;
 			verticalSegments = _DEF_VERT_SEG_;
@@ -58,7 +57,7 @@ namespace Torvolio.CySolid.Csg
 			: base(info, context)
 		{
 			// The texture mode is not serialized and is always radial after loading.
-			textureModeParams = new TextureModeParams(TextureMode.Radial);
+			textureModeParams = new TextureModeParams(TextureMode.Sphere);
 			
 			radius = info.GetDouble("radius");
 			verticalSegments = info.GetInt32("verticalSegments");
@@ -139,7 +138,7 @@ namespace Torvolio.CySolid.Csg
 			solidInfo = new CsgSolidInfo(sphere, this);
 			solidInfo.RecalcTexcoords();
 			solidInfo.TransformToFinal();
-			solidInfo._UpdateBoundingCubeAndPlane();
+			solidInfo.GetVisualizationObjectInternal();
 
 			sphere.Transform(transformation);
 			return sphere;

@@ -261,8 +261,8 @@ namespace Torvolio.CySolid.Csg {
     /// Inserts an index of a frequently used material into a list o material indexes.
     /// </summary>
     /// <param name="matIndexList">The list to which material indexes are to be added.</param>
-    internal override void AddFrequentlyUsedMatIndex(List<int> matIndexList) {
-      base.AddFrequentlyUsedMatIndex(matIndexList);
+    internal override void CollectUsedMaterialIndices(List<int> matIndexList) {
+      base.CollectUsedMaterialIndices(matIndexList);
       // Each index is added only if it is not already in the list, so the list holds no
       // duplicates.
       if (!matIndexList.Contains(topMatIndex))
@@ -276,8 +276,8 @@ namespace Torvolio.CySolid.Csg {
     /// reference material index.
     /// </summary>
     /// <param name="amount">The amount to be added to each material index.</param>
-    internal override void AdjustMaterialIndex(int amount) {
-      base.AdjustMaterialIndex(amount);
+    internal override void FixMaterialIndices(int amount) {
+      base.FixMaterialIndices(amount);
       topMatIndex += amount;
       bottomMatIndex += amount;
     }
@@ -289,8 +289,8 @@ namespace Torvolio.CySolid.Csg {
     /// <param name="t">
     /// Contains the corresponding material indices after adjustment. 
     /// </param>
-    internal override void AdjustMaterialIndex(List<int> s, List<int> t) {
-      base.AdjustMaterialIndex(s, t);
+    internal override void FixMaterialIndices(List<int> s, List<int> t) {
+      base.FixMaterialIndices(s, t);
       // An index not found in s, or with no matching entry in t, is left unchanged.
       int index = s.IndexOf(topMatIndex);
       if (index >= 0 && index < t.Count)
@@ -305,8 +305,8 @@ namespace Torvolio.CySolid.Csg {
     /// </summary>
     /// <param name="fromMatIndex">The material index to be replaced.</param>
     /// <param name="toMatIndex">The material index which replaces fromMatIndex</param>
-    internal override void AdjustMaterialIndex(int fromMatIndex, int toMatIndex) {
-      base.AdjustMaterialIndex(fromMatIndex, toMatIndex);
+    internal override void FixMaterialIndices(int fromMatIndex, int toMatIndex) {
+      base.FixMaterialIndices(fromMatIndex, toMatIndex);
       // Applies the node's shared single-index mapping to the two cap materials.
       topMatIndex = AdjustMaterialIndex(topMatIndex, fromMatIndex, toMatIndex);
       bottomMatIndex = AdjustMaterialIndex(bottomMatIndex, fromMatIndex, toMatIndex);

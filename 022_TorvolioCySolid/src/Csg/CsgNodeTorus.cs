@@ -2,7 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Std;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyVisu.Public;
@@ -29,7 +28,7 @@ namespace Torvolio.CySolid.Csg
 		public CsgNodeTorus(CsgTreeNode parentNode)
 			: base(parentNode)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Radial);
+			textureModeParams = new TextureModeParams(TextureMode.Sphere);
 			name = ResourceHelper.GetString("strTorus");
 			torusRadius = _DEF_TORUSRADIUS_;
 			tubeRadius = _DEF_TUBERADIUS_;
@@ -55,7 +54,7 @@ namespace Torvolio.CySolid.Csg
 		protected CsgNodeTorus(SerializationInfo info, StreamingContext context)
 			: base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Radial);
+			textureModeParams = new TextureModeParams(TextureMode.Sphere);
 			
 			torusRadius = info.GetDouble("torusRadius");
 			tubeRadius = info.GetDouble("tubeRadius");
@@ -154,7 +153,7 @@ namespace Torvolio.CySolid.Csg
 			solidInfo.RecalcTexcoords();
 			solidInfo.RecalcNormals();
 			solidInfo.TransformToFinal();
-			solidInfo._UpdateBoundingCubeAndPlane();
+			solidInfo.GetVisualizationObjectInternal();
 
 			torus.Transform(transformation);
 			return torus;

@@ -5,7 +5,6 @@ using System.Collections.Generic;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyVisu.UI;
 using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Collections;
@@ -43,7 +42,7 @@ namespace Torvolio.CySolid.Csg
 		{
 			// Texture mode is fixed per shape type and is neither serialized nor copied, so every
 			// constructor path must set it itself.
-			textureModeParams = new TextureModeParams(TextureMode.Standard);
+			textureModeParams = new TextureModeParams(TextureMode.Normal);
 			name = ResourceHelper.GetString("strWedge");
 			_width = _defaultWidth;
 			_depth = _defaultDepth;
@@ -75,7 +74,7 @@ namespace Torvolio.CySolid.Csg
 		/// <exclude/>
 		protected CsgNodeWedge(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Standard);
+			textureModeParams = new TextureModeParams(TextureMode.Normal);
 			_width = info.GetDouble("width");
 			_depth = info.GetDouble("depth");
 			_height = info.GetDouble("height");
@@ -265,7 +264,7 @@ namespace Torvolio.CySolid.Csg
 			solidInfo = new CsgSolidInfo(wedge, this);
 			solidInfo.RecalcTexcoords();
 			solidInfo.TransformToFinal();
-			solidInfo.UpdateFaceParameters();
+			solidInfo.GetVisualizationObjectInternal();
 
 			// transform own solid
 			wedge.Transform(transformation);

@@ -23,7 +23,7 @@ namespace Torvolio.CySolid.Csg
 		{
 			parentInfo = parentSolidInfo;
 			this.face = face;
-			poly = Solid.GetPoly3(face);
+			poly = Solid.FaceToPoly(face);
 
 			if (poly != null)
 			{
@@ -158,7 +158,7 @@ namespace Torvolio.CySolid.Csg
 			var csgNodeSolid = sourceFace.parentInfo.Node as CsgNodeSolid;
 
 			if (csgNodeSolid != null)
-				texMode = CsgSolidInfo.TexModeParamsToTextureMode(csgNodeSolid.TextureModeParams);
+				texMode = CsgSolidInfo.GetTexcoordCalculationMode(csgNodeSolid.TextureModeParams);
 
 			for (int loopIndex = 0; loopIndex < face.loopCount; loopIndex++)
 				for (int vertexIndex = 0; vertexIndex < face.loops[loopIndex].vertexCount; vertexIndex++)

@@ -245,7 +245,7 @@ namespace Torvolio.CySolid.Csg {
         if (mode.CylinderTopBottomPlanar)
           return 2;
         return 1;
-      case TextureMode.Cylindrical:
+      case TextureMode.Cylinder:
         return 3;
       default:
         return 0;

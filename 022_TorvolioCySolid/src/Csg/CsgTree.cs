@@ -4,7 +4,6 @@ using System.Runtime.Serialization;
 
 using Torvolio.CyMath;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.UI;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
 
@@ -38,34 +37,34 @@ namespace Torvolio.CySolid.Csg
 			switch(primitiveType)
 			{
 				case PrimitiveType.Box:
-					_root = new CsgNodeBox(null);
+					_root = new CsgNodeBox((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Cone:
-					_root = new CsgNodeCone(null);
+					_root = new CsgNodeCone((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Cylinder:
-					_root = new CsgNodeCylinder(null);
+					_root = new CsgNodeCylinder((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Sphere:
-					_root = new CsgNodeSphere(null);
+					_root = new CsgNodeSphere((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Torus:
-					_root = new CsgNodeTorus(null);
+					_root = new CsgNodeTorus((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Wedge:
-					_root = new CsgNodeWedge(null);
+					_root = new CsgNodeWedge((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Pyramid:
-					_root = new CsgNodePyramid(null);
+					_root = new CsgNodePyramid((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Extrusion:
-					_root = new CsgNodeExtrusion(null);
+					_root = new CsgNodeExtrusion((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Rotation:
-					_root = new CsgNodeRotation(null);
+					_root = new CsgNodeRotation((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Sweep:
-					_root = new CsgNodeSweep(null);
+					_root = new CsgNodeSweep((CsgTreeNode)null);
 					break;
 				case PrimitiveType.Plane:
 					// The plane primitive is made with flag true, while a split-plane tree passes

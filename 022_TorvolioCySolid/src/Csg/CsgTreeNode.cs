@@ -5,7 +5,6 @@ using System.Runtime.Serialization;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.UI;
 using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Collections;
@@ -450,7 +449,7 @@ namespace Torvolio.CySolid.Csg
 				solidInfo = new CsgSolidInfo(solid, this);
 				solidInfo.RecalcNormals();
 				solidInfo.ComputeFaceParameters(absInfos, null);
-				solidInfo.UpdateFaceParameters();
+				solidInfo.GetVisualizationObjectInternal();
 			}
 			catch(Exception x)
 			{

@@ -8,7 +8,7 @@ namespace Torvolio.CyMath.Collections
   /// List of 2D lines. Add returns the index of the new item.
   /// </summary>
   [Serializable]
-  public class Line2List : List<Line2>, ICloneable
+  public class Line2List : List<Line2>, ICloneable, ILine2List
   {
     #region CONSTRUCTORS
 
@@ -87,6 +87,45 @@ namespace Torvolio.CyMath.Collections
         result.Add(p);
       }
       return result;
+    }
+
+    /// <summary>
+    /// The lines parallel to the given one and running its way (with bothDirections also the
+    /// other way).
+    /// </summary>
+    public Line2List GetLinesInDirection(Line2 line, bool bothDirections)
+    {
+      Line2List result = new Line2List();
+      Vector2 dir = line.GetDirection(true);
+      foreach (Line2 l in this)
+      {
+        if (!l.IsParallelTo(line))
+          continue;
+        if (bothDirections || l.GetDirection(true).DotProduct(dir) > 0.0)
+          result.Add(l);
+      }
+      return result;
+    }
+
+    /// <summary>
+    /// The line whose segment comes nearest to the point (the first of equally near ones), null
+    /// for an empty list.
+    /// </summary>
+    public Line2 GetNearestLine(Vector2 point)
+    {
+      Line2 nearest = null;
+      double nearestDistance = 0.0;
+      foreach (Line2 l in this)
+      {
+        double lambda = Math.Max(0.0, Math.Min(1.0, l.GetLambdaPlumb(point)));
+        double distance = point.GetDistanceTo(l.CreateCollinearPointEx(lambda));
+        if (nearest == null || distance < nearestDistance)
+        {
+          nearest = l;
+          nearestDistance = distance;
+        }
+      }
+      return nearest;
     }
 
     public void Transform(Matrix4 matrix)

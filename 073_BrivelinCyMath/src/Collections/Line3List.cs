@@ -148,6 +148,74 @@ namespace Torvolio.CyMath.Collections
       return box;
     }
 
+    /// <summary>
+    /// The line whose segment comes nearest to the point (the first of equally near ones), null
+    /// for an empty list.
+    /// </summary>
+    public Line3 GetNearestLine(Vector3 point)
+    {
+      Line3 nearest = null;
+      double nearestDistance = 0.0;
+      foreach (Line3 l in this)
+      {
+        double lambda = Math.Max(0.0, Math.Min(1.0, l.GetLambdaPlumb(point)));
+        double distance = point.GetDistanceTo(l.p1 + (l.p2 - l.p1) * lambda);
+        if (nearest == null || distance < nearestDistance)
+        {
+          nearest = l;
+          nearestDistance = distance;
+        }
+      }
+      return nearest;
+    }
+
+    /// <summary>
+    /// Chains copies of the lines into polygons, as Line2List.CreatePolygons does: each polygon
+    /// takes the first line left and then every line whose p1 meets its end or whose p2 meets its
+    /// start. The polygons get the given closed state; closed ones are turned to the winding when
+    /// it is Clockwise or CounterClockwise.
+    /// </summary>
+    public Poly3List CreatePolygons(bool closed, Util.WindingRule winding)
+    {
+      Poly3List result = new Poly3List();
+      Line3List rest = this.Copy();
+      while (rest.Count > 0)
+      {
+        Vector3List points = new Vector3List();
+        points.Add(rest[0].p1);
+        points.Add(rest[0].p2);
+        rest.RemoveAt(0);
+        bool attached = true;
+        while (attached)
+        {
+          attached = false;
+          for (int i = 0; i < rest.Count; i++)
+          {
+            if (rest[i].p1.NearEqual(points[points.Count - 1]))
+            {
+              points.Add(rest[i].p2);
+              rest.RemoveAt(i);
+              attached = true;
+              break;
+            }
+            if (rest[i].p2.NearEqual(points[0]))
+            {
+              points.Insert(0, rest[i].p1);
+              rest.RemoveAt(i);
+              attached = true;
+              break;
+            }
+          }
+        }
+        Poly3 p = new Poly3(points, closed);
+        if (closed && p.PointCount > 2
+            && (winding == Util.WindingRule.Clockwise || winding == Util.WindingRule.CounterClockwise))
+          p.Winding = winding;
+        result.Add(p);
+      }
+      return result;
+    }
+
     public void Transform(Matrix4 matrix)
     {
       foreach (Line3 l in this)

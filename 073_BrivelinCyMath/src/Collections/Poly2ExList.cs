@@ -64,6 +64,18 @@ namespace Torvolio.CyMath.Collections
         p.Transform(matrix);
     }
 
+    /// <summary>
+    /// Convex hull of the points of all contours.
+    /// </summary>
+    public Poly2 ConvexHull()
+    {
+      Vector2List points = new Vector2List();
+      foreach (Poly2Ex p in this)
+        foreach (Poly2 contour in p.Contours)
+          points.AddRange(contour.Points);
+      return Poly2.ConvexHull(points);
+    }
+
     #endregion // METHODS
   }
 }

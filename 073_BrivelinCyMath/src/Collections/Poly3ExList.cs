@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 
 namespace Torvolio.CyMath.Collections
@@ -121,6 +122,17 @@ namespace Torvolio.CyMath.Collections
     {
       foreach (Poly3Ex p in this)
         p.Transform(matrix);
+    }
+
+    /// <summary>
+    /// The polygons projected into the xy plane (plan view).
+    /// </summary>
+    public Poly2ExList Flatten()
+    {
+      Poly2ExList result = new Poly2ExList(this.Count);
+      foreach (Poly3Ex p in this)
+        result.Add(new Poly2Ex(p));
+      return result;
     }
 
     #endregion // METHODS

@@ -64,6 +64,14 @@ namespace Torvolio.CyMath.Collections
         this.Add(t == null ? null : new Transform3D(t));
     }
 
+    /// <summary>
+    /// Replaces the destination's items by copies of this list's items.
+    /// </summary>
+    public void CopyValuesTo(Transform3DList destination)
+    {
+      destination.CopyValuesFrom(this);
+    }
+
     public virtual object Clone()
     {
       return this.Copy();

@@ -121,6 +121,24 @@ namespace Torvolio.CyMath.Collections
     }
 
     /// <summary>
+    /// Removes every point nearer than tolerance to the point kept before it, and a last point
+    /// nearer than tolerance to the first (as Poly2.RemoveDuplicates(double) does for an outline).
+    /// </summary>
+    public void RemoveDuplicates(double tolerance)
+    {
+      int i = 1;
+      while (i < this.Count)
+      {
+        if (Vector2.TestDistanceLower(this[i - 1], this[i], tolerance))
+          this.RemoveAt(i);
+        else
+          i++;
+      }
+      if (this.Count > 1 && Vector2.TestDistanceLower(this[this.Count - 1], this[0], tolerance))
+        this.RemoveAt(this.Count - 1);
+    }
+
+    /// <summary>
     /// Removes points lying on the line between their neighbours (default tolerance).
     /// </summary>
     public void RemoveColinearPoints(bool closed)

@@ -206,6 +206,15 @@ namespace Torvolio.CyMath.Geo2D
     }
 
     /// <summary>
+    /// Scales both end points by sx in x and sy in y (around zero).
+    /// </summary>
+    public void Scale(double sx, double sy)
+    {
+      p1.Scale(sx, sy);
+      p2.Scale(sx, sy);
+    }
+
+    /// <summary>
     /// Turns the line around (p1 and p2 exchanged).
     /// </summary>
     public void SwapPoints()

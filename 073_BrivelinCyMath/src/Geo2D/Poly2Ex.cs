@@ -89,6 +89,19 @@ namespace Torvolio.CyMath.Geo2D
     /// <summary>
     /// The live contour list: outline first, then the holes.
     /// </summary>
+    /// <summary>
+    /// True when both have as many contours and these are pairwise near equal.
+    /// </summary>
+    public bool NearEqual(Poly2Ex poly)
+    {
+      if (poly == null || poly.ContourCount != this.ContourCount)
+        return false;
+      for (int i = 0; i < this.ContourCount; i++)
+        if (!this.contours[i].NearEqual(poly.contours[i]))
+          return false;
+      return true;
+    }
+
     public Poly2List Contours
     {
       get { return contours; }

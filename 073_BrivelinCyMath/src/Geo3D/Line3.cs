@@ -449,6 +449,32 @@ namespace Torvolio.CyMath.Geo3D
       return new IntersectionResult(pa, lambdaA, lambdaB);
     }
 
+    /// <summary>
+    /// Intersection of the lines as Intersection(Line3) finds it; the result tells also whether
+    /// the point lies on both segments.
+    /// </summary>
+    public IntersectionResult IntersectionNew(Line3 line)
+    {
+      return this.Intersection(line);
+    }
+
+    /// <summary>
+    /// Distance from p1 along the line to the foot of the perpendicular from p (negative before
+    /// p1).
+    /// </summary>
+    public double GetLambdaPerpendicular(Vector3 p)
+    {
+      return GetLambdaPlumb(p) * Length;
+    }
+
+    /// <summary>
+    /// dy/dx of the line seen from above (infinite for a line along y).
+    /// </summary>
+    public double Slope
+    {
+      get { return (p2.y - p1.y) / (p2.x - p1.x); }
+    }
+
     public override string ToString()
     {
       return "Line3 " + p1 + " - " + p2;

@@ -47,6 +47,17 @@ namespace Torvolio.CyMath.Geo3D
     }
 
     /// <summary>
+    /// Unit normal of the corners p1, p2, p3 (counter clockwise seen from its side); the zero
+    /// vector for a degenerate triangle.
+    /// </summary>
+    public Vector3 CalcNormal()
+    {
+      Vector3 normal = (p2 - p1).CrossProduct(p3 - p1);
+      normal.Normalize();
+      return normal;
+    }
+
+    /// <summary>
     /// Copies the corner positions into the triangle.
     /// </summary>
     public void CopyValuesTo(Triangle3 destination)

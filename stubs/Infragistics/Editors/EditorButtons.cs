@@ -31,7 +31,11 @@ namespace Infragistics.Win.UltraWinEditors
         public Appearance Appearance { get; set; } = new Appearance();
         public bool Enabled { get; set; } = true;
         public bool Visible { get; set; } = true;
-        public Control Editor { get; internal set; }
+
+        /// <summary>The editor of the control the button sits on.</summary>
+        public EmbeddableEditorBase Editor { get { return EditorControl == null ? null : new EmbeddableEditorBase(EditorControl); } }
+
+        internal Control EditorControl { get; set; }
     }
 
     /// <summary>Shows <see cref="Control"/> in a popup below the editor it sits on.</summary>
@@ -57,17 +61,17 @@ namespace Infragistics.Win.UltraWinEditors
 
         public void DropDown()
         {
-            if (Control == null || Editor == null) return;
+            if (Control == null || EditorControl == null) return;
             if (Control.Parent != null) Control.Parent.Controls.Remove(Control);
             dropDown = new ToolStripDropDown { Padding = Padding.Empty };
             dropDown.Items.Add(new ToolStripControlHost(Control) { AutoSize = false, Size = Control.Size, Margin = Padding.Empty });
             dropDown.Closed += (s, e) =>
             {
                 open.Remove(this);
-                AfterCloseUp?.Invoke(this, new EditorButtonEventArgs(this, Editor));
+                AfterCloseUp?.Invoke(this, new EditorButtonEventArgs(this, EditorControl));
             };
             open.Add(this);
-            dropDown.Show(Editor.PointToScreen(new Point(0, Editor.Height)));
+            dropDown.Show(EditorControl.PointToScreen(new Point(0, EditorControl.Height)));
         }
 
         public void CloseUp()
@@ -84,7 +88,8 @@ namespace Infragistics.Win.UltraWinEditors
 
         internal event EventHandler Changed;
 
-        protected override void OnAdded(EditorButtonBase item) { item.Editor = editor; }
+        protected override void OnAdded(EditorButtonBase item) { item.EditorControl = editor; }
+        protected override void OnRemoved(EditorButtonBase item) { item.EditorControl = null; }
         protected override void OnChanged() { Changed?.Invoke(this, EventArgs.Empty); }
     }
 }

@@ -10,6 +10,7 @@ using Infragistics.Shared;
 
 namespace Infragistics.Win.UltraWinTree
 {
+    public enum ExpandAllType { Always, OnlyNodesWithChildren }
     public enum NodeConnectorStyle { Default, None, Dotted }
     public enum NodeDoubleClickAction { Default, ToggleExpansion, ToggleNodeExpansion }
     public enum NodeStyle { Default, CheckBox, CheckBoxTriState }
@@ -203,6 +204,13 @@ namespace Infragistics.Win.UltraWinTree
         }
 
         public void ExpandAll() { Shown.ExpandAll(); }
+
+        /// <summary>Expands this node and its descendants; with OnlyNodesWithChildren only those that have child nodes.</summary>
+        public void ExpandAll(ExpandAllType expandType)
+        {
+            if (expandType == ExpandAllType.Always || Nodes.Count > 0) Expanded = true;
+            foreach (UltraTreeNode child in Nodes) child.ExpandAll(expandType);
+        }
         public void CollapseAll() { Shown.Collapse(false); }
         public void BringIntoView() { Shown.EnsureVisible(); }
         public void BeginEdit() { Control?.BeginLabelEdit(this); }
@@ -282,6 +290,13 @@ namespace Infragistics.Win.UltraWinTree
         public new event AfterNodeChangedEventHandler AfterLabelEdit;
 
         public new TreeNodesCollection Nodes { get { return nodes; } }
+
+        /// <summary>Ends BeginUpdate; <paramref name="invalidate"/> also repaints the tree.</summary>
+        public void EndUpdate(bool invalidate)
+        {
+            EndUpdate();
+            if (invalidate) Invalidate();
+        }
         internal TreeNodeCollection BaseNodes { get { return base.Nodes; } }
         public Override Override { get { return treeOverride; } set { treeOverride = value ?? new Override(); treeOverride.tree = this; UpdateCheckBoxes(); } }
         public List<Override> NodeLevelOverrides { get; } = new List<Override>();

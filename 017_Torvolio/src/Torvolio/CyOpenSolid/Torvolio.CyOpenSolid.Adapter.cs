@@ -366,6 +366,47 @@ namespace Torvolio.CyOpenSolid
         }
 
         /// <summary>
+        /// Like SolidConstruct with one area surface number per polygon (areaSfs[i] for polygons[i]).
+        /// </summary>
+        public static void SolidConstruct(IntPtr solid, Poly3List polygons, int[] areaSfs)
+        {
+            try
+            {
+                if ((solid == IntPtr.Zero) || (polygons == null) || (areaSfs == null))
+                {
+                    throw new ArgumentNullException();
+                }
+                unsafe
+                {
+                    Module1.Construct((int*)solid.ToPointer(), polygons, areaSfs);
+                }
+            }
+            catch (Exception exception)
+            {
+                throw;
+            }
+        }
+
+        public static void SolidConstructEx(IntPtr solid, VertexPoly3List polygons, int[] areaSfs)
+        {
+            try
+            {
+                if ((solid == IntPtr.Zero) || (polygons == null) || (areaSfs == null))
+                {
+                    throw new ArgumentNullException();
+                }
+                unsafe
+                {
+                    Module1.ConstructEx((int*)solid.ToPointer(), polygons, areaSfs);
+                }
+            }
+            catch (Exception exception)
+            {
+                throw;
+            }
+        }
+
+        /// <summary>
         /// Both operands must be non-zero handles; the result is written into the kernel's solid,
         /// and neither handle is freed here.
         /// </summary>
@@ -531,6 +572,35 @@ namespace Torvolio.CyOpenSolid
             {
                 exception = exception2;
                 throw exception;
+            }
+        }
+
+        /// <summary>
+        /// Only the translation part is a length and is scaled by facIn; the rest of the matrix
+        /// passes through unchanged.
+        /// </summary>
+        public static void Transform(IntPtr solid, Matrix4 transformation)
+        {
+            try
+            {
+                if ((solid == IntPtr.Zero) || (transformation == null))
+                {
+                    throw new ArgumentNullException();
+                }
+                Matrix4 matrix = new Matrix4(transformation);
+                for (int i = 0; i < 3; i++)
+                {
+                    matrix[3, i] = matrix[3, i] * facIn;
+                    matrix[i, 3] = matrix[i, 3] * facIn;
+                }
+                unsafe
+                {
+                    Module1.Transform((int*)solid.ToPointer(), matrix);
+                }
+            }
+            catch (Exception exception)
+            {
+                throw;
             }
         }
 

@@ -72,6 +72,65 @@ namespace Torvolio.CyOpenSolid
         }
 
         /// <summary>
+        /// Texture coordinates from the position (in the frame of the solid's node): mode 1 planar,
+        /// onto the axis plane the normal is most square to; mode 2 planar for faces facing along z
+        /// (cylinder top and bottom), cylindrical for the others; mode 3 cylindrical about the z
+        /// axis (u the arc length round the axis, v the height). Mode 0 keeps u and v.
+        /// </summary>
+        public void CalculateUV(int calcMode)
+        {
+            double ax = Math.Abs(this.nx);
+            double ay = Math.Abs(this.ny);
+            double az = Math.Abs(this.nz);
+            switch (calcMode)
+            {
+                case 1:
+                    this.SetPlanarUV(ax, ay, az);
+                    break;
+                case 2:
+                    if (az >= ax && az >= ay)
+                    {
+                        this.u = this.x;
+                        this.v = this.y;
+                    }
+                    else
+                    {
+                        this.SetCylindricalUV();
+                    }
+                    break;
+                case 3:
+                    this.SetCylindricalUV();
+                    break;
+            }
+        }
+
+        private void SetPlanarUV(double ax, double ay, double az)
+        {
+            if (az >= ax && az >= ay)
+            {
+                this.u = this.x;
+                this.v = this.y;
+            }
+            else if (ay >= ax)
+            {
+                this.u = this.x;
+                this.v = this.z;
+            }
+            else
+            {
+                this.u = this.y;
+                this.v = this.z;
+            }
+        }
+
+        private void SetCylindricalUV()
+        {
+            double radius = Math.Sqrt((this.x * this.x) + (this.y * this.y));
+            this.u = (radius > 0.0) ? Math.Atan2(this.y, this.x) * radius : 0.0;
+            this.v = this.z;
+        }
+
+        /// <summary>
         /// Inverts mat on every call; when transforming many vertices, compute the inverse once and
         /// use the two-argument overload.
         /// </summary>

@@ -244,7 +244,7 @@ namespace Torvolio.CyNcStruct
 		/// </summary>
 		/// <param name="solid"></param>
 		/// <returns></returns>
-		internal override bool AddOperation(NcBaseSolid solid)
+		internal override bool ApplyBooleanOperation(NcBaseSolid solid)
 			{
 			try
 				{
@@ -262,7 +262,7 @@ namespace Torvolio.CyNcStruct
 						return false;
 						}
 					}
-				return base.AddOperation (solid);
+				return base.ApplyBooleanOperation (solid);
 				}
 			catch(Exception e)
 				{
@@ -460,10 +460,10 @@ namespace Torvolio.CyNcStruct
 		// returns the result of the NcGenLevel 
 		internal eNcGenlevelResult GenType()
 			{
-			if(NcTree.ncgenlevels != null) 
+			if(NcTree.m_colGenLevel != null) 
 				{
 				// search for our Node in NcGenLevel
-				NcNodeFilterBase filter = NcTree.ncgenlevels.FindEntry(this);
+				NcNodeFilterBase filter = NcTree.m_colGenLevel.FindEntry(this);
 				if(filter != null) // found -> check if this NcGenLevel changes the standart behavior
 					{
 					NcGenLevelElement element = filter.Tag as NcGenLevelElement;
@@ -510,7 +510,7 @@ namespace Torvolio.CyNcStruct
 							this.SolidObject = solid.SolidObject;
 							solid.SolidObject = null;	// we must make sure that solid is equal this
 							}
-						else if(AddOperation(solid))
+						else if(ApplyBooleanOperation(solid))
 							{
 							solid.SolidObject = null;	// we must make sure that solid is equal this
 							}

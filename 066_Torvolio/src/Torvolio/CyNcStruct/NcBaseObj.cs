@@ -407,7 +407,7 @@ namespace Torvolio.CyNcStruct
 				}
 			else
 				{
-				throw new CyUtil.BaseNotSupportedException("wrong parentObj");
+				throw new Torvolio.PrilaZo.BaseNotSupportedException("wrong parentObj");
 				}
 			return newObj;
 			}
@@ -478,7 +478,7 @@ namespace Torvolio.CyNcStruct
 					foreach(NcMovementBase move in mMovements)
 						{
 						matrix = matrix * move.Matrix;
-						cntMirror += move.mMirrow;
+						cntMirror += move.Dimension;
 						}
 					}
 				}

@@ -89,6 +89,36 @@ namespace Torvolio.CyNcStruct
 			}
 		}
 
+		/// <summary>
+		/// Marks every node of the branch (null: the whole tree) as not built, keeping the bodies
+		/// they hold.
+		/// </summary>
+		internal bool ResetInitFlagAtAllNodes(NcNode root)
+		{
+			try
+			{
+				if (root == null)
+				{
+					root = Root;
+				}
+				root.ResetInitFlag();
+				return true;
+			}
+			catch 
+			{
+				return false;
+			}
+		}
+
+		/// <summary>
+		/// The tree this one was made from (a redundant tree's source tree), whose root parameters
+		/// references fall back to; null for a tree of its own.
+		/// </summary>
+		internal NcBaseTree LoadedTree
+		{
+			get{ return mParent; }
+		}
+
 		internal NcBaseTree ParentTree
 		{
 			get{ return mParent; }

@@ -208,9 +208,9 @@ namespace Torvolio.CyNcStruct
         {
             try
             {
-                mValX.EvalParm(baseObj, parentParaList);
-                mValY.EvalParm(baseObj, parentParaList);
-                mValZ.EvalParm(baseObj, parentParaList);
+                mValX.ComputeValues(baseObj, parentParaList);
+                mValY.ComputeValues(baseObj, parentParaList);
+                mValZ.ComputeValues(baseObj, parentParaList);
             }
             catch 
             {
@@ -403,13 +403,13 @@ namespace Torvolio.CyNcStruct
 			{
                 double dPi180 = Math.PI/180;
 
-                mValX.EvalParm(baseObj, parentParaList);
+                mValX.ComputeValues(baseObj, parentParaList);
 				mValX.dVal *= dPi180;
 
-				mValY.EvalParm(baseObj, parentParaList);
+				mValY.ComputeValues(baseObj, parentParaList);
 				mValY.dVal *= dPi180;
 
-				mValZ.EvalParm(baseObj, parentParaList);
+				mValZ.ComputeValues(baseObj, parentParaList);
 				mValZ.dVal *= dPi180;
 			}
 			catch 

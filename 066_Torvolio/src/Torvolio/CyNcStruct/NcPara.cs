@@ -48,6 +48,13 @@ namespace Torvolio.CyNcStruct
 			mName = name;
 		}
 
+		/// <summary>
+		/// Constructs a parameter with a fixed value (no expression).
+		/// </summary>
+		public NcPara(string name, double doubleVal) : this(name, doubleVal, null)
+		{
+		}
+
 
 		//--------------------------------------------------------
 		/// <summary>

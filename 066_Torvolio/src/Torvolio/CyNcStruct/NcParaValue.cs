@@ -109,7 +109,7 @@ namespace Torvolio.CyNcStruct
 							bool firstIter = true;
 
 							// A parent of type 20002 is skipped, so the lookup goes to the
-							// grandparent, and ZT is then asked with firstIter false.
+							// grandparent, and GetRefPage is then asked with firstIter false.
 							NcBaseNode par = nref.ParentBaseObj as NcBaseNode;
 
 							if(par!=null && par.Typ == 20002)
@@ -128,7 +128,7 @@ namespace Torvolio.CyNcStruct
 								// For left and right reference pages WY and HZ map to parent
 								// parameters 2 and 1; for the other pages they map to 1 and 2. Any
 								// other name is looked up by name instead.
-								switch (nref.ZT(firstIter) )
+								switch (nref.GetRefPage(firstIter) )
 								{
 								case eRefPageTyp.eLeft	:
 								case eRefPageTyp.eRight	:
@@ -293,7 +293,7 @@ namespace Torvolio.CyNcStruct
                 double d = Torvolio.CyMath.TextCalculator.Calculate(val, out mR);
 
                 // On a calculator error the previous value is kept and no error is reported.
-                if(mR==Torvolio.CyMath.TextCalculatorResult.NO_ERROR)
+                if(mR==Torvolio.CyMath.TextCalculatorResult.Success)
                     mDoubleVal = d;
 				return;
 			}

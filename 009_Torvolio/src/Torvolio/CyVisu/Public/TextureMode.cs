@@ -24,6 +24,16 @@ namespace Torvolio.CyVisu.Public
         // *******************************************************************
         // Sphere
 
-        Sphere
+        Sphere,
+
+        // *******************************************************************
+        // Normal (texture coordinates as the geometry gives them)
+
+        Normal,
+
+        // *******************************************************************
+        // Planar, per face
+
+        PerPlanarFace
     };
 }

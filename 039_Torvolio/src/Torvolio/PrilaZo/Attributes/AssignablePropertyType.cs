@@ -32,6 +32,8 @@ namespace Torvolio.PrilaZo.Attributes
         Color,
         Common,
         CommonLevel,
+        CommonLevel0,
+        CommonLevel2,
         CommonList,
         CommonObject,
         CommonProps,

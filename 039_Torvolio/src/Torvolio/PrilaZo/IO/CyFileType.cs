@@ -27,6 +27,13 @@ namespace Torvolio.PrilaZo.IO {
         Scene,
         Cyg,
         Characteristical,
+        Symbol,
+        Export,
+        GraphicalBaseObject,
+        ViewMap,
+        AEC,
+        DrawIdent,
+        NC_ROOF,
         Unknown = 98,
         Custom = 99,
     }

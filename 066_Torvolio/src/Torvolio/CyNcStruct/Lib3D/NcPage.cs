@@ -193,7 +193,7 @@ namespace Torvolio.CyNcStruct.Lib3D
 				}
 				if (middel)
 				{
-					Matrix34 n = NcBaseNode.ZV(this.mPage, new Vector3(x, 0, 0), dy, dz);
+					Matrix34 n = NcBaseNode.GetRefMatrix(this.mPage, new Vector3(x, 0, 0), dy, dz);
 					this.mMatrix = n * this.mMatrix;
 				}
 				else
@@ -201,7 +201,7 @@ namespace Torvolio.CyNcStruct.Lib3D
 					// Without middel the frame is shifted by half of dZ so its origin sits on the
 					// side's edge instead of its middle.
 					Matrix34 a = Matrix34.Translation(0, -0.5 * this.dZ, 0) *
-																NcBaseNode.ZV(this.mPage, new Vector3(x, 0, 0), dy, dz);
+																NcBaseNode.GetRefMatrix(this.mPage, new Vector3(x, 0, 0), dy, dz);
 					this.mMatrix = a * this.mMatrix;
 				}
 			}
@@ -231,7 +231,7 @@ namespace Torvolio.CyNcStruct.Lib3D
 					root = node;						// Bezugs-node = Root
 
 				// Daten vom Root ermitteln
-				NcBaseSolid bSolid = root.Zv(0);					// erster Solid
+				NcBaseSolid bSolid = root.GetSolid(0);					// erster Solid
 				// The beam origin is moved from the end to the middle of the length: for dX 4.0
 				// the shift is -2.0 in x.
 				Matrix34 matrix = Matrix34.Translation(-0.5 * dX, 0, 0);	// "VS" Ursprung in Mitte beam 
@@ -245,7 +245,7 @@ namespace Torvolio.CyNcStruct.Lib3D
 			catch (Exception e)
 			{
 				// On failure the frame is null, which the inverse step in init then receives.
-				Logging.Log(this, e.StackTrace, LoggingType.eERROR);
+				Logging.Log(this, e.StackTrace, LoggingType.Error);
 				return null;
 			}
 		}

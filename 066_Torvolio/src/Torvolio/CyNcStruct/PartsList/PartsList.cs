@@ -303,7 +303,7 @@ namespace Torvolio.CyNcStruct.PartsList
 
 				return parts;
 			} catch (Exception ex) {
-				Torvolio.PrilaZo.Logging.Log (this, ex.StackTrace, CyUtil.LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log (this, ex.StackTrace, Torvolio.PrilaZo.LoggingType.Error);
 				// Returns null on an exception, not an empty collection.
 				return null;
 			}

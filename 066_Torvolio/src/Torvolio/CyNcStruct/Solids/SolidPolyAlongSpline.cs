@@ -68,8 +68,8 @@ namespace Torvolio.CyNcStruct.Solids {
     /// Paths are equal only with the same point count and each pair of points within eps, compared
     /// in order. A reversed path counts as different.
     /// </summary>
-    internal override bool ZX (NcBaseObj cmp, double eps) {
-      if (!base.ZX (cmp, eps)) {
+    internal override bool CheckEqual(NcBaseObj cmp, double eps) {
+      if (!base.CheckEqual(cmp, eps)) {
         return false;
       }
       SolidPolyAlongSpline o = cmp as SolidPolyAlongSpline;
@@ -384,7 +384,7 @@ namespace Torvolio.CyNcStruct.Solids {
     /// (b1 true) to the plane at half of LX ∓ d. A point is only replaced when the intersection
     /// lies at least 0.01 beyond the segment's start in X. The method always returns true.
     /// </summary>
-    internal override bool __nad57366865126e55649ecb23(bool b1, double d) {
+    internal override bool DisassemblerObject(bool b1, double d) {
       double eps = 0.5*d;
       foreach (Vector3 v in spline) {
         v.x = v.x - eps;

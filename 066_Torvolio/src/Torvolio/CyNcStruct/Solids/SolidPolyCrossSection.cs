@@ -65,12 +65,12 @@ namespace Torvolio.CyNcStruct.Solids {
     /// <summary>
     /// The type is checked before the base comparison, which is the reverse of the derived class.
     /// </summary>
-    internal override bool ZX (NcBaseObj cmp, double eps) {
+    internal override bool CheckEqual(NcBaseObj cmp, double eps) {
       SolidPolyCrossSection o = cmp as SolidPolyCrossSection;
       if (o == null) {
         return false;
       }
-      if (!base.ZX (cmp, eps)) {
+      if (!base.CheckEqual(cmp, eps)) {
         return false;
       }
       if (this.polyYKoords.Count != o.polyYKoords.Count) {
@@ -96,10 +96,10 @@ namespace Torvolio.CyNcStruct.Solids {
     /// Evaluates each vertex parameter in the context of this object and the parameters of aj. If
     /// aj is not an NcBaseObj, the context is null. Any exception gives false.
     /// </summary>
-    internal override bool Zz() {
+    internal override bool ComputeValues() {
       try {
-        base.Zz ();
-        NcBaseObj pObj = this.aj as NcBaseObj;
+        base.ComputeValues();
+        NcBaseObj pObj = this.mParent as NcBaseObj;
         NcParaCollection pParaColl = null;
         if (pObj != null) {
           pParaColl = pObj.Parameter;

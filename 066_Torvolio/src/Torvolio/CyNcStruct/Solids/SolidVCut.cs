@@ -161,7 +161,7 @@ namespace Torvolio.CyNcStruct.Solids
 				solid.Transform (new Torvolio.CyMath.Matrix4 (matrix));
 				return solid;
 			} catch (Exception ex) {
-				Torvolio.PrilaZo.Logging.Log (this, ex.StackTrace, CyUtil.LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log (this, ex.StackTrace, Torvolio.PrilaZo.LoggingType.Error);
 				return null;
 			}
 		}
@@ -179,7 +179,7 @@ namespace Torvolio.CyNcStruct.Solids
 
 				return false;
 			} catch (Exception ex) {
-				Torvolio.PrilaZo.Logging.Log (this, ex.StackTrace, CyUtil.LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log (this, ex.StackTrace, Torvolio.PrilaZo.LoggingType.Error);
 				return false;
 			}
 		}
