@@ -130,6 +130,17 @@ namespace Torvolio.CyMath.Tests
     }
 
     [Fact]
+    public void EdgeBehindANearerTriangleIsCutAway()
+    {
+      HiddenLine.HiddenLine hiddenLine = new HiddenLine.HiddenLine(HiddenLine.eUnitOfMeasurement.Millimeter);
+      hiddenLine.AddTriangle(new Vector3(0, 0, 1), new Vector3(4, 0, 1), new Vector3(0, 4, 1), false, false, false, false, null);
+      hiddenLine.AddTriangle(new Vector3(-2, 1, 0), new Vector3(6, 1, 0), new Vector3(2, 5, 0), true, false, false, false, null);
+      Poly2List visible = hiddenLine.Compute();
+      Assert.Equal(2, visible.Count);
+      Assert.Equal(5.0, visible[0].Points[0].GetDistanceTo(visible[0].Points[1]) + visible[1].Points[0].GetDistanceTo(visible[1].Points[1]), 6);
+    }
+
+    [Fact]
     public void OutlineIsAppendedFromItsStartIndexRoundToTheStart()
     {
       Vector3List square = Poly3.CreateShapeRectangular(2, 2).Points;

@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using Torvolio.CyMath.Geo2D;
 
@@ -140,6 +141,55 @@ namespace Torvolio.CyMath.Collections
         l.Translate(dx, dy);
     }
 
+    /// <summary>
+    /// Enumerator over the items; like the list's own, it fails once the list has changed.
+    /// </summary>
+    public new ILine2Enumerator GetEnumerator()
+    {
+      return new Enumerator(this);
+    }
+
     #endregion // METHODS
+
+    #region Enumerator
+
+    sealed class Enumerator : ILine2Enumerator, IEnumerator<Line2>
+    {
+      readonly List<Line2> list;
+      List<Line2>.Enumerator inner;
+
+      internal Enumerator(List<Line2> list)
+      {
+        this.list = list;
+        this.inner = list.GetEnumerator();
+      }
+
+      public Line2 Current
+      {
+        get { return inner.Current; }
+      }
+
+      object IEnumerator.Current
+      {
+        get { return inner.Current; }
+      }
+
+      public bool MoveNext()
+      {
+        return inner.MoveNext();
+      }
+
+      public void Reset()
+      {
+        inner = list.GetEnumerator();
+      }
+
+      public void Dispose()
+      {
+        inner.Dispose();
+      }
+    }
+
+    #endregion // Enumerator
   }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
@@ -57,6 +58,15 @@ namespace Torvolio.CyMath.Collections
     public virtual object Clone()
     {
       return this.Copy();
+    }
+
+    /// <summary>
+    /// A list holding the same lines for callers that may only read: adding or removing lines
+    /// on it leaves the given list as it is.
+    /// </summary>
+    public static Line3List ReadOnly(Line3List list)
+    {
+      return new Line3List(list);
     }
 
     /// <summary>
@@ -228,6 +238,55 @@ namespace Torvolio.CyMath.Collections
         l.Translate(translation);
     }
 
+    /// <summary>
+    /// Enumerator over the items; like the list's own, it fails once the list has changed.
+    /// </summary>
+    public new ILine3Enumerator GetEnumerator()
+    {
+      return new Enumerator(this);
+    }
+
     #endregion // METHODS
+
+    #region Enumerator
+
+    sealed class Enumerator : ILine3Enumerator, IEnumerator<Line3>
+    {
+      readonly List<Line3> list;
+      List<Line3>.Enumerator inner;
+
+      internal Enumerator(List<Line3> list)
+      {
+        this.list = list;
+        this.inner = list.GetEnumerator();
+      }
+
+      public Line3 Current
+      {
+        get { return inner.Current; }
+      }
+
+      object IEnumerator.Current
+      {
+        get { return inner.Current; }
+      }
+
+      public bool MoveNext()
+      {
+        return inner.MoveNext();
+      }
+
+      public void Reset()
+      {
+        inner = list.GetEnumerator();
+      }
+
+      public void Dispose()
+      {
+        inner.Dispose();
+      }
+    }
+
+    #endregion // Enumerator
   }
 }

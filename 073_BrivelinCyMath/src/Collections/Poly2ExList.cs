@@ -58,6 +58,20 @@ namespace Torvolio.CyMath.Collections
       return this.Copy();
     }
 
+    /// <summary>
+    /// Sum of the areas.
+    /// </summary>
+    public double Area
+    {
+      get
+      {
+        double area = 0.0;
+        foreach (Poly2Ex p in this)
+          area += p.Area;
+        return area;
+      }
+    }
+
     public void Transform(Matrix4 matrix)
     {
       foreach (Poly2Ex p in this)

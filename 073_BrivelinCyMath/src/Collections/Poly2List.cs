@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
@@ -111,6 +112,55 @@ namespace Torvolio.CyMath.Collections
         p.Translate(dx, dy);
     }
 
+    /// <summary>
+    /// Enumerator over the items; like the list's own, it fails once the list has changed.
+    /// </summary>
+    public new IPoly2Enumerator GetEnumerator()
+    {
+      return new Enumerator(this);
+    }
+
     #endregion // METHODS
+
+    #region Enumerator
+
+    sealed class Enumerator : IPoly2Enumerator, IEnumerator<Poly2>
+    {
+      readonly List<Poly2> list;
+      List<Poly2>.Enumerator inner;
+
+      internal Enumerator(List<Poly2> list)
+      {
+        this.list = list;
+        this.inner = list.GetEnumerator();
+      }
+
+      public Poly2 Current
+      {
+        get { return inner.Current; }
+      }
+
+      object IEnumerator.Current
+      {
+        get { return inner.Current; }
+      }
+
+      public bool MoveNext()
+      {
+        return inner.MoveNext();
+      }
+
+      public void Reset()
+      {
+        inner = list.GetEnumerator();
+      }
+
+      public void Dispose()
+      {
+        inner.Dispose();
+      }
+    }
+
+    #endregion // Enumerator
   }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
@@ -135,6 +136,55 @@ namespace Torvolio.CyMath.Collections
       return result;
     }
 
+    /// <summary>
+    /// Enumerator over the items; like the list's own, it fails once the list has changed.
+    /// </summary>
+    public new IPoly3ExEnumerator GetEnumerator()
+    {
+      return new Enumerator(this);
+    }
+
     #endregion // METHODS
+
+    #region Enumerator
+
+    sealed class Enumerator : IPoly3ExEnumerator, IEnumerator<Poly3Ex>
+    {
+      readonly List<Poly3Ex> list;
+      List<Poly3Ex>.Enumerator inner;
+
+      internal Enumerator(List<Poly3Ex> list)
+      {
+        this.list = list;
+        this.inner = list.GetEnumerator();
+      }
+
+      public Poly3Ex Current
+      {
+        get { return inner.Current; }
+      }
+
+      object IEnumerator.Current
+      {
+        get { return inner.Current; }
+      }
+
+      public bool MoveNext()
+      {
+        return inner.MoveNext();
+      }
+
+      public void Reset()
+      {
+        inner = list.GetEnumerator();
+      }
+
+      public void Dispose()
+      {
+        inner.Dispose();
+      }
+    }
+
+    #endregion // Enumerator
   }
 }

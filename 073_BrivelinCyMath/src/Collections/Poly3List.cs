@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using Torvolio.CyMath.Geo3D;
 
@@ -81,6 +82,55 @@ namespace Torvolio.CyMath.Collections
         p.Transform(matrix);
     }
 
+    /// <summary>
+    /// Enumerator over the items; like the list's own, it fails once the list has changed.
+    /// </summary>
+    public new IPoly3Enumerator GetEnumerator()
+    {
+      return new Enumerator(this);
+    }
+
     #endregion // METHODS
+
+    #region Enumerator
+
+    sealed class Enumerator : IPoly3Enumerator, IEnumerator<Poly3>
+    {
+      readonly List<Poly3> list;
+      List<Poly3>.Enumerator inner;
+
+      internal Enumerator(List<Poly3> list)
+      {
+        this.list = list;
+        this.inner = list.GetEnumerator();
+      }
+
+      public Poly3 Current
+      {
+        get { return inner.Current; }
+      }
+
+      object IEnumerator.Current
+      {
+        get { return inner.Current; }
+      }
+
+      public bool MoveNext()
+      {
+        return inner.MoveNext();
+      }
+
+      public void Reset()
+      {
+        inner = list.GetEnumerator();
+      }
+
+      public void Dispose()
+      {
+        inner.Dispose();
+      }
+    }
+
+    #endregion // Enumerator
   }
 }

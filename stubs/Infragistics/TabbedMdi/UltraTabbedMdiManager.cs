@@ -2,6 +2,7 @@
 // above the MDI client area); choosing a tab activates the child, children are maximized while it is enabled.
 using System;
 using System.ComponentModel;
+using System.Drawing;
 using System.Windows.Forms;
 
 namespace Infragistics.Win.UltraWinTabbedMdi
@@ -80,7 +81,7 @@ namespace Infragistics.Win.UltraWinTabbedMdi
                 foreach (Form child in mdiParent.MdiChildren)
                 {
                     if (!child.Visible) continue;
-                    var page = new TabPage(child.Text) { Tag = child };
+                    var page = new TabPage(TabCaption(child.Text)) { Tag = child };
                     strip.TabPages.Add(page);
                     if (ReferenceEquals(child, mdiParent.ActiveMdiChild)) strip.SelectedTab = page;
                     if (child.WindowState != FormWindowState.Maximized) child.WindowState = FormWindowState.Maximized;
@@ -88,6 +89,24 @@ namespace Infragistics.Win.UltraWinTabbedMdi
                 strip.Visible = strip.TabPages.Count > 0;
             }
             finally { syncing = false; }
+        }
+
+        /// <summary>
+        /// The caption shown on a tab: cut to TabGroupSettings.MaxTabWidth (when set), ending in "..." when the tab
+        /// appearance's TextTrimming is EllipsisCharacter.
+        /// </summary>
+        private string TabCaption(string text)
+        {
+            text = text ?? "";
+            int max = TabGroupSettings.MaxTabWidth;
+            if (max <= 0 || strip == null) return text;
+            const int padding = 12;
+            Font font = strip.Font;
+            if (TextRenderer.MeasureText(text, font).Width + padding <= max) return text;
+            string tail = TabSettings.TabAppearance.TextTrimming == TextTrimming.EllipsisCharacter ? "\u2026" : "";
+            int length = text.Length;
+            while (length > 0 && TextRenderer.MeasureText(text.Substring(0, length) + tail, font).Width + padding > max) length--;
+            return text.Substring(0, length) + tail;
         }
     }
 }

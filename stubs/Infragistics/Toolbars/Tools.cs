@@ -217,6 +217,15 @@ namespace Infragistics.Win.UltraWinToolbars
 
         public int MaxLength { get; set; }
 
+        private string text = "";
+
+        /// <summary>The text in the edit portion: the chosen entry's text, else the text set here (kept on the root tool).</summary>
+        public string Text
+        {
+            get { var root = (ComboBoxTool)RootAs; return SelectedItem != null ? SelectedItem.DisplayText : root.text; }
+            set { var root = (ComboBoxTool)RootAs; root.text = value ?? ""; OnSharedPropsChanged(); }
+        }
+
         /// <summary>The chosen entry; choosing one raises the manager's ToolValueChanged.</summary>
         public ValueListItem SelectedItem
         {
@@ -257,6 +266,10 @@ namespace Infragistics.Win.UltraWinToolbars
                 combo.Items.Clear();
                 foreach (ValueListItem entry in ValueList.ValueListItems) combo.Items.Add(entry.DisplayText);
                 combo.SelectedIndex = SelectedIndex < combo.Items.Count ? SelectedIndex : -1;
+                // With no entry chosen the combo shows the tool's Text (an editable style is needed to show free text).
+                string shownText = ((ComboBoxTool)RootAs).text;
+                combo.DropDownStyle = combo.SelectedIndex < 0 && shownText.Length > 0 ? ComboBoxStyle.DropDown : ComboBoxStyle.DropDownList;
+                if (combo.SelectedIndex < 0 && shownText.Length > 0) combo.Text = shownText;
                 if (MaxLength > 0) combo.MaxLength = MaxLength;
             }
             finally { updating = false; }

@@ -113,7 +113,14 @@ namespace Infragistics.Win.UltraWinToolbars
             if (updateCount == 0 && layoutPending) OnToolbarsChanged();
         }
 
-        public void HideToolbars() { foreach (UltraToolbar toolbar in Toolbars) toolbar.Visible = false; }
+        /// <summary>True hides every toolbar but the main menu bar (their own Visible is kept); false shows them again.</summary>
+        public bool HideToolbars
+        {
+            get { return hideToolbars; }
+            set { if (hideToolbars != value) { hideToolbars = value; OnToolbarsChanged(); } }
+        }
+
+        private bool hideToolbars;
 
         /// <summary>Shows the popup menu <paramref name="popupMenuKey"/> when the control is right-clicked.</summary>
         public void SetContextMenuUltra(Control control, string popupMenuKey)
@@ -192,7 +199,7 @@ namespace Infragistics.Win.UltraWinToolbars
                     GetDockArea(DockedPosition.Top).AddStrip(Ribbon.BuildStrip(), 0);
                 foreach (UltraToolbar toolbar in rows)
                 {
-                    if (!toolbar.Visible) { toolbar.strip = null; continue; }
+                    if (!toolbar.Visible || (hideToolbars && !toolbar.IsMainMenuBar)) { toolbar.strip = null; continue; }
                     DockedPosition position = toolbar.DockedPosition == DockedPosition.Floating ? DockedPosition.Top : toolbar.DockedPosition;
                     ToolStrip strip = toolbar.BuildStrip();
                     strip.MouseUp += Strip_MouseUp;

@@ -27,6 +27,7 @@ namespace Infragistics.Win
         public GradientAlignment BackGradientAlignment { get; set; }
         public HAlign ImageHAlign { get; set; }
         public VAlign ImageVAlign { get; set; }
+        public TextTrimming TextTrimming { get; set; }
         internal HAlign TextHAlign { get; set; }
         internal VAlign TextVAlign { get; set; }
 

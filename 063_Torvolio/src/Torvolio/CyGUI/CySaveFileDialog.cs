@@ -64,6 +64,20 @@ namespace Torvolio.CyGUI
 		}
 
 		/// <summary>
+		/// Initializes a new instance of CySaveFileDialog that opens at a file: an existing file
+		/// is shown in its folder and selected; a file not written yet leaves the dialog in the
+		/// type's last used folder.
+		/// </summary>
+		/// <param name="fileType">The file type.</param>
+		/// <param name="writerList">The writer list.</param>
+		/// <param name="fileName">The full path of the file.</param>
+		public CySaveFileDialog(CyFileType fileType, WriterList writerList, string fileName)
+			: this(fileType, -1, null, writerList, null)
+		{
+			InitialFile = fileName;
+		}
+
+		/// <summary>
 		/// Initializes a new instance of CySaveFileDialog
 		/// </summary>
 		/// <param name="fileTypeID">fileTypeID</param>

@@ -18,7 +18,14 @@ namespace Torvolio.CyVisu.Files
     /// <summary>
     /// A new kind goes after this one, so the values already in use keep their numbers.
     /// </summary>
-    SolarPanel				// Solar Panel
+    SolarPanel,				// Solar Panel
+    Column,				// column
+    Wall,				// wall
+    Plane,				// plane
+    LightBulb,				// light bulb
+    Radiator,				// radiator
+    LightStrip,				// light strip
+    PLUDocument				// PLU document
 
   }
 

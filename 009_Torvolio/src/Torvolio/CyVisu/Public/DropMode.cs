@@ -22,7 +22,8 @@ namespace Torvolio.CyVisu.Public
     /// Values are numbered from zero in order, so new modes go at the end.
     /// </summary>
     Ceiling,				// object can only be moved along the ceiling
-    Object				// object can be moved onto other objects
+    Object,				// object can be moved onto other objects
+    FixedHeight			// object stands at its floor height above the terrain
   }
 
 }

@@ -1235,6 +1235,23 @@ namespace Torvolio.CyVisu.Public
 		}
 
 		/// <summary>
+		/// Creates a node that shows drag points of the given kind (as its snap points).
+		/// </summary>
+		public static IDragpointsNode CreateDragpointsNode(DragpointsType type, System.Collections.Generic.List<Vector3> points, bool closed)
+		{
+			try
+			{
+				IDragpointsNode node = new Torvolio.CyVisu.Geometry.DragpointsNode(FindSceneNodeFactory("SceneNode"), type, points, closed);
+				ms_sceneNodes.Add(node.GUID, node);
+				return node;
+			}
+			catch
+			{
+				return null;
+			}
+		}
+
+		/// <summary>
 		/// Creates an ambient light node.
 		/// </summary>
 		public static ILightNode CreateAmbientLight()

@@ -42,6 +42,16 @@ namespace Torvolio.PrilaZo.Attributes
         }
 
         /// <summary>
+        /// Gets or sets the type of the control (a UserControl with a default constructor) that
+        /// shows the options of assigning this property; null when there are none.
+        /// </summary>
+        public Type OptionsControlType
+        {
+            get { return this.optionsControlType; }
+            set { this.optionsControlType = value; }
+        }
+
+        /// <summary>
         /// Gets the display name: the resource string, or the resource name when the resource
         /// class has no such string.
         /// </summary>
@@ -69,5 +79,6 @@ namespace Torvolio.PrilaZo.Attributes
         private readonly Type resourceType;
         private readonly string resourceName;
         private readonly AssignablePropertyType propertyType;
+        private Type optionsControlType;
     }
 }

@@ -16,6 +16,12 @@ namespace Torvolio.PrilaZo.IO
 	/// </summary>
 	public class TorvolioFile : ChunkedFile
 	{
+		/// <summary>
+		/// Extension of the program's document (project) files, the first of the document file
+		/// types.
+		/// </summary>
+		public static readonly string FileHeaderProduct = ".cyag";
+
 		#region Erros
 
 		public bool TryRepairRead(Stream inStream)

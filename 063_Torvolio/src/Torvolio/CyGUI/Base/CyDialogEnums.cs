@@ -85,7 +85,25 @@ namespace Torvolio.CyGUI.Base
 	{
 		Singular,
 		Plural,
-		Genitive
+		Genitive,
+		/// <summary>
+		/// The technical name of the type.
+		/// </summary>
+		Technical,
+		/// <summary>
+		/// The name given to an object of the type that has no name of its own.
+		/// </summary>
+		Unnamed,
+		ShortTypeName,
+		LongTypeName,
+		/// <summary>
+		/// The name of the type in tree views.
+		/// </summary>
+		TreeViewTypeName,
+		/// <summary>
+		/// The name of the type's references (edit) page.
+		/// </summary>
+		EditReference
 	}
 
 	/// <summary>

@@ -36,6 +36,42 @@ namespace Torvolio.CyGUI.Drawing
 			get{ return globalTextVariables; }
 		}
 
+		// The DIN line styles of the pen styles, which the 2D views clone.
+		static readonly DINLineStyleTable lineStyleTable = CreateLineStyleTable();
+		/// <summary>
+		/// The DIN line styles of the pen styles (lines of style DinLineStyle).
+		/// </summary>
+		public static DINLineStyleTable LineStyleTable
+		{
+			get{ return lineStyleTable; }
+		}
+
+		static readonly GDIDeviationLineStyleList gdiDeviationLineStyleList = new GDIDeviationLineStyleList();
+		/// <summary>
+		/// The deviation line styles of the pen styles (lines of style Deviation); clone an entry
+		/// before scaling it.
+		/// </summary>
+		public static GDIDeviationLineStyleList GdiDeviationLineStyleList
+		{
+			get{ return gdiDeviationLineStyleList; }
+		}
+
+		static readonly CustomHatches.UsedCustomHatches usedCustomHatches = new CustomHatches.UsedCustomHatches();
+		/// <summary>
+		/// The custom hatches in use in the application.
+		/// </summary>
+		public static CustomHatches.UsedCustomHatches UsedCustomHatches
+		{
+			get{ return usedCustomHatches; }
+		}
+
+		private static DINLineStyleTable CreateLineStyleTable()
+		{
+			DINLineStyleTable table = new DINLineStyleTable();
+			table.CreatePens();
+			return table;
+		}
+
 		#region Constructor
 
 		private DrawUtil()
@@ -64,6 +100,29 @@ namespace Torvolio.CyGUI.Drawing
 			// The channels are rebuilt as an int; an alpha of 128 or more shifts past bit 31 and
 			// gives a negative value, which FromArgb still reads as the same ARGB bits.
 			return Color.FromArgb( blue | ( green << 8 ) | ( red << 16 ) | ( alpha << 24 ) );
+		}
+
+		#endregion
+		#region ComputeAktivViewScaleValue
+
+		/// <summary>
+		/// The screen resolution the zoom-scaled widths are given for.
+		/// </summary>
+		private const double ScreenDpi = 96.0;
+
+		/// <summary>
+		/// The width (in millimetres, as line widths are kept) that shows a line of the given
+		/// plotted width at its true size in the active view: on paper at 1:viewScale the width
+		/// stands for width * viewScale / 1000 world units, which the view shows at
+		/// worldCoordScaleFactor pixels a unit; the pixels are given back as millimetres at 96
+		/// dpi. For example 0.5 mm at 1:50 is 0.025 world units; at 400 pixels a unit that is 10
+		/// pixels, or 2.646 mm.
+		/// </summary>
+		public static float ComputeAktivViewScaleValue( double viewScale, double worldCoordScaleFactor, float width )
+		{
+			double worldWidth = width * viewScale / 1000.0;
+			double pixels = worldWidth * worldCoordScaleFactor;
+			return (float)( pixels * 25.4 / ScreenDpi );
 		}
 
 		#endregion

@@ -52,7 +52,19 @@ namespace Torvolio.CyGUI.Drawing
 	{
 		Empty,
 		Solid,
-		Filled
+		Filled,
+		/// <summary>
+		/// Solid line whose dash pattern is the DIN line type of its pen style, fitted to the line.
+		/// </summary>
+		DinLineStyle,
+		/// <summary>
+		/// Drawn as the deviation line style (e.g. insulation zig-zag) of its pen style.
+		/// </summary>
+		Deviation,
+		/// <summary>
+		/// Drawn with the pen scaled over the object's extent, like a back line.
+		/// </summary>
+		UseBackLine
 	}
 
 	public enum PenStyle

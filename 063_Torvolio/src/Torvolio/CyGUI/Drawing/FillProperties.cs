@@ -6,6 +6,7 @@ using System.Text;
 using Infragistics.Win.UltraWinToolbars;
 
 using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing.CustomHatches;
 using Torvolio.CyGUI.Resources;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
@@ -115,6 +116,8 @@ namespace Torvolio.CyGUI.Drawing
 
 				if (this.DataVersion >= 31)
 					this.transparency = info.GetDouble ("transparency");
+
+				this.cHatch = info.GetValue ("cHatch", typeof (CustomHatch)) as CustomHatch;
 			}
 			catch
 			{
@@ -297,6 +300,26 @@ namespace Torvolio.CyGUI.Drawing
 			set
 			{
 				this.gradientMode = value;
+			}
+		}
+
+		/// <summary>
+		/// Liest oder schreibt die benutzerdefinierte Schraffur (Füllungsstil CustomHatch).
+		/// </summary>
+		[AssignableProperty (typeof (ResourceHelper), "strCustomHatch", AssignablePropertyType.RelativeReplace)]
+		public CustomHatch CHatch
+		{
+			get
+			{
+				if (this.cHatch == null)
+				{
+					this.cHatch = new CustomHatch ();
+				}
+				return this.cHatch;
+			}
+			set
+			{
+				this.cHatch = value;
 			}
 		}
 
@@ -942,6 +965,7 @@ namespace Torvolio.CyGUI.Drawing
 			info.AddValue ("LinearGradientMode", this.gradientMode);
 			info.AddValue ("zoomImage", this.fillImage);
 			info.AddValue ("transparency", this.transparency);
+			info.AddValue ("cHatch", this.cHatch);
 		}
 
 		/// <summary>
@@ -1014,6 +1038,12 @@ namespace Torvolio.CyGUI.Drawing
 			dest.gradientMode = this.gradientMode;
 			dest.fillImage = this.fillImage;
 			dest.transparency = this.transparency;
+			if (this.cHatch == null)
+				dest.cHatch = null;
+			else if (dest.cHatch == null)
+				dest.cHatch = new CustomHatch (this.cHatch);
+			else
+				dest.cHatch.CopyValuesFrom (this.cHatch);
 		}
 
 		#endregion
@@ -1043,6 +1073,7 @@ namespace Torvolio.CyGUI.Drawing
 		private LinearGradientMode gradientMode;
 		private bool fillImage;
 		private double transparency;
+		private CustomHatch cHatch;
 
 		private const double TransparencyThreshold = 0.9;
 
