@@ -3,26 +3,18 @@ using System.Diagnostics;
 using System.Windows.Forms;
 using Torvolio.CaltaRa;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Editing.AssignProperties;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Graphics3D;
-using Torvolio.CyCore.Guides;
 using Torvolio.CyCore.Licensing;
 using Torvolio.CyCore.Measurement;
 using Torvolio.CyCore.Measuring;
-using Torvolio.CyCore.Sections;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Tools.MultiCopy;
-using Torvolio.CyCore.Tools.Output;
-using Torvolio.CyCore.Undo;
-using Torvolio.CyCore.Utilities;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
-using Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu.Public;
 using Infragistics.Win.UltraWinDock;
@@ -169,7 +161,7 @@ namespace Torvolio.ZenlaFen
                     if (spView != null)
                     {
                         if (buttons == MouseButtons.Left)
-                            _printDocument?.ShowPrintDialog();
+                            m_printDocument?.ShowPrintDialog();
                         else if (buttons == MouseButtons.Right)
                         {
                         }
@@ -303,7 +295,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // The tooltip display follows the button's Checked state.
                         if (buttons == MouseButtons.Left)
-                            ShowToolTips = stateButtonTool1.Checked;
+                            m_ButtonToolTipsMode = stateButtonTool1.Checked;
                         else if (buttons == MouseButtons.Right)
                         {
                         }
@@ -389,7 +381,7 @@ namespace Torvolio.ZenlaFen
                         // of the settings the dialog shows. SyncSnapToolStates runs after the
                         // dialog closes, so the snap buttons match any changes made there.
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
+                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags);
                         SyncSnapToolStates();
                     }
                     else if (buttons == MouseButtons.Right)
@@ -401,7 +393,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // false opens the application part of the same settings dialog.
                         Application.Settings.ShowCommon = false;
-                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
+                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags);
                         SyncSnapToolStates();
                     }
                     else if (buttons == MouseButtons.Right)
@@ -410,7 +402,7 @@ namespace Torvolio.ZenlaFen
                     break;
                 case "VisuSettings":
                     if (buttons == MouseButtons.Left)
-                        Application.VisuSettings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON);
+                        Application.VisuSettings.ShowDialog(this, CyBaseDialog.minCreateFlags);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
@@ -440,7 +432,7 @@ namespace Torvolio.ZenlaFen
                         // is index 1. SyncSnapToolStates then brings the toolbar buttons in line
                         // with whatever the dialog changed.
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 1); // click to grid page
+                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 1); // click to grid page
                         SyncSnapToolStates();
                     }
                     break;
@@ -460,7 +452,7 @@ namespace Torvolio.ZenlaFen
                     {
                         Application.Settings.ShowCommon = true;
                         // Snap and SnapOnObjects both open the common settings on page index 3.
-                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 3); // click to snap page
+                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 3); // click to snap page
                         SyncSnapToolStates();
                     }
                     break;
@@ -477,7 +469,7 @@ namespace Torvolio.ZenlaFen
                     else if (buttons == MouseButtons.Right)
                     {
                         Application.Settings.ShowCommon = true;
-                        Application.Settings.ShowDialog(this, DialogCreateFlags.HIDE_APPLY_BUTTON, 3); // click to snap page
+                        Application.Settings.ShowDialog(this, CyBaseDialog.minCreateFlags, 3); // click to snap page
                         SyncSnapToolStates();
                     }
                     break;
@@ -2144,7 +2136,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_WIREFRAME;
+                                viewMap3D.DisplayMode = DisplayMode.Wire;
                                 // When the mode is chosen from a menu, the menu takes over the
                                 // chosen item's small image. The menu button then shows the active
                                 // mode. The background cases below do the same.
@@ -2165,7 +2157,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_SHADEDWIREFRAME;
+                                viewMap3D.DisplayMode = DisplayMode.Inklined;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2183,7 +2175,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_FULLFEATURED;
+                                viewMap3D.DisplayMode = DisplayMode.FullFeatured;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2201,7 +2193,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_GOURAUD;
+                                viewMap3D.DisplayMode = DisplayMode.GouraudTextured;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2219,7 +2211,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_HIDDENLINE;
+                                viewMap3D.DisplayMode = DisplayMode.HiddenLine;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2288,7 +2280,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_STANDARD;
+                                viewMap3D.BackgroundMode = BackgroundMode.ImageStretch;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2306,7 +2298,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_TILE;
+                                viewMap3D.BackgroundMode = BackgroundMode.ImageTile;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2324,7 +2316,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_IMAGE;
+                                viewMap3D.BackgroundMode = BackgroundMode.ImageCenter;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2342,7 +2334,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_ENVIRONMENT;
+                                viewMap3D.BackgroundMode = BackgroundMode.ImageEnvMap;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2360,7 +2352,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_COLOR;
+                                viewMap3D.BackgroundMode = BackgroundMode.SingleColor;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2378,7 +2370,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_GRADIENT;
+                                viewMap3D.BackgroundMode = BackgroundMode.GradientColors;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;

@@ -8,12 +8,8 @@ using Torvolio.PrilaZo;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.PlugIn;
-using Torvolio.CyCore.Commands;
-using Torvolio.CyCore.AEC;
 using Torvolio.CyGUI;
 using Torvolio.CyPlugIn;
-using Torvolio.CyCore.Entities;
-using Torvolio.Catalog;
 
 using Infragistics.Win;
 using Infragistics.Win.UltraWinToolbars;

@@ -12,11 +12,7 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyMath;
-using Torvolio.BrasaVelLibrary;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Database;
-using Torvolio.BrasaVelLibrary.OpenGl;
-using Torvolio.CyVisu.OpenGL;
 using Torvolio.CyCatalog;
 
 

@@ -7,9 +7,12 @@ using System.Threading;
 using System.Windows.Forms;
 using Torvolio.CaltaRa;
 using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Export;
+using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
+using Torvolio.CyCore.Views;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
@@ -217,6 +220,114 @@ namespace Torvolio.ZenlaFen
         {
         }
 
+        public IView CreateView(Document document, ViewMan viewMan, BFoil activeFoil, bool fullscreen) {
+            // Any null argument yields null, and nothing is created or added to the document.
+            if (document == null || viewMan == null || activeFoil == null) {
+                return null;
+            }
+            MDIChild view = null;
+            BView viewFoil = null;
+
+            ViewMan2D viewMan2D = viewMan as ViewMan2D;
+            if (viewMan2D != null) {
+                view = new View2D(this, document, viewMan2D);
+                BasePropertiesCollList propertiesList = new BasePropertiesCollList(null, 1);
+                View2DProperties viewProperties = new View2DProperties(viewMan2D is ViewManSection);
+                viewProperties.ObjectName = view.GetViewTitle();
+                viewProperties.Scale = viewMan2D.Scale;
+                // RepresentationFlags is read as a bit set. For example, a value of 5 turns on
+                // Exact3DObjects and SectionHiddenLine and leaves Contour3DObjects off.
+                viewProperties.Exact3DObjects = ((int)viewMan2D.RepresentationFlags & 1) == 1;
+                viewProperties.Contour3DObjects = ((int)viewMan2D.RepresentationFlags & 2) == 2;
+                viewProperties.SectionHiddenLine = ((int)viewMan2D.RepresentationFlags & 4) == 4;
+                ViewManSection viewManSection = viewMan2D as ViewManSection;
+                if (viewManSection != null) {
+                    viewProperties.SectionView = true;
+                    viewProperties.ClipLineProps = viewManSection.ClipLineProps;
+                    viewProperties.ClipFillProps = viewManSection.ClipDefaultFillProps;
+                }
+                propertiesList.Add(viewProperties);
+                viewFoil = new BView2D(view, document, view.ViewName, new WorkingPlane(activeFoil.WorkingPlane), propertiesList);
+            }
+
+            ViewMan3D viewMan3D = viewMan as ViewMan3D;
+            // A 3D view man yields either a fullscreen or a docked 3D view, depending on the
+            // fullscreen flag.
+            if (viewMan3D != null) {
+                if (fullscreen) {
+                    // A view of its own (no MDI child), without border, shown modal over the screen.
+                    view = new View3D(null, document, viewMan3D);
+                    view.FormBorderStyle = FormBorderStyle.None;
+                } else {
+                    view = new View3D(this, document, viewMan3D);
+                }
+                BasePropertiesCollList propertiesList = new BasePropertiesCollList(null, 3);
+                View3DProperties viewProperties = new View3DProperties();
+                viewProperties.ObjectName = view.GetViewTitle();
+                propertiesList.Add(viewProperties);
+                propertiesList.Add(Torvolio.CyCore.Application.VisuSettings.View);
+                propertiesList.Add(Torvolio.CyCore.Application.VisuSettings.Snap3d);
+                propertiesList.Add(Torvolio.CyCore.Application.VisuSettings.SunAndMoon);
+                propertiesList.Add(Torvolio.CyCore.Application.VisuSettings.Raytrace);
+                propertiesList.Add(Torvolio.CyCore.Application.VisuSettings.Walkthrough);
+                viewFoil = new BView3D(view, document, view.ViewName, new WorkingPlane(activeFoil.WorkingPlane), propertiesList);
+            }
+
+            // A view man that is neither 2D nor 3D gives no view, and the document is left
+            // untouched.
+            if (view == null) {
+                return null;
+            }
+            // The view map receives both foils before the view man inserts its objects and before
+            // the view and foil are added to the document.
+            view.ViewMap.ActiveFoil = activeFoil;
+            view.ViewMap.ViewFoil = viewFoil;
+            viewMan.InsertAllObjects();
+            document.AddViewMan(viewMan);
+            document.Views.Add(view);
+            document.AddFoil(viewFoil, true);
+
+            if (fullscreen) {
+                // ActiveMdiChild is still the window that was active before, because the new view
+                // has not been shown yet. Its viewpoint, background, display mode, lights and
+                // projection are copied over.
+                View3D activeView3D = ActiveMdiChild as View3D;
+                if (activeView3D != null) {
+                    ViewMap3D sourceMap = activeView3D.ViewMap as ViewMap3D;
+                    ViewMap3D targetMap = view.ViewMap as ViewMap3D;
+                    if (sourceMap != null && targetMap != null) {
+                        BViewPoint viewPoint = sourceMap.ExtractViewPoint();
+                        targetMap.SetViewpoint(viewPoint);
+                        targetMap.Renderer.BackgroundColor = sourceMap.Renderer.BackgroundColor;
+                        targetMap.Renderer.BackgroundImage = sourceMap.Renderer.BackgroundImage;
+                        targetMap.Renderer.BackgroundMode = sourceMap.Renderer.BackgroundMode;
+                        targetMap.Renderer.TopColor = sourceMap.Renderer.TopColor;
+                        targetMap.Renderer.HighColor = sourceMap.Renderer.HighColor;
+                        targetMap.Renderer.LowColor = sourceMap.Renderer.LowColor;
+                        targetMap.Renderer.BottomColor = sourceMap.Renderer.BottomColor;
+                        targetMap.Renderer.DisplayMode = sourceMap.Renderer.DisplayMode;
+                        targetMap.InternalLightsOn = sourceMap.InternalLightsOn;
+                        targetMap.IsOrtho = sourceMap.IsOrtho;
+                    }
+                }
+                // The fullscreen view is sized to the whole bounds of the screen that holds this
+                // window's client area, falling back to the primary screen.
+                Screen screen = Screen.FromRectangle(RectangleToScreen(ClientRectangle));
+                if (screen == null) {
+                    screen = Screen.PrimaryScreen;
+                }
+                Rectangle bounds = screen.Bounds;
+                view.Location = new Point(bounds.Left, bounds.Top);
+                view.Size = new Size(bounds.Width, bounds.Height);
+                // ShowDialog is modal, so a fullscreen CreateView does not return until that view
+                // is closed.
+                view.ShowDialog();
+            } else {
+                view.Show();
+            }
+            return view;
+        }
+
         public IView RecreateView(Document document, ViewMan viewMan, Guid viewGuid, CyFormProps formProps, Guid activeFoilGuid, BView viewFoil)
         {
             // Returns null unless document, view manager and view foil are all given.
@@ -382,25 +493,25 @@ namespace Torvolio.ZenlaFen
         {
             Torvolio.CyCore.Application.MDIParent = this;
 
-            var cyFileType1 = IOManager.IORegistry[CyFileType.CyDocument];
+            var cyFileType1 = IOManager.IORegistry[CyFileType.Document];
             cyFileType1.Loaders.Add(new DocumentLoader());
             cyFileType1.Writers.Add(new DocumentWriter());
 
-            var cyFileType2 = IOManager.IORegistry[CyFileType.Cy2DSymbol];
+            var cyFileType2 = IOManager.IORegistry[CyFileType.Symbol];
             cyFileType2.Loaders.Add(new SymbolLoader());
             cyFileType2.Writers.Add(new SymbolWriter());
 
-            var cyFileType3 = IOManager.IORegistry[CyFileType.CyExport];
+            var cyFileType3 = IOManager.IORegistry[CyFileType.Export];
             cyFileType3.Writers.Add(new ReportWriter(new ReportData(), false));
 
-            var cyFileType4 = IOManager.IORegistry[CyFileType.CyExportTemplate];
+            var cyFileType4 = IOManager.IORegistry[CyFileType.ReportTemplate];
             cyFileType4.Loaders.Add(new ReportTemplateLoader());
 
             var cyFileType5 = IOManager.IORegistry[CyFileType.BrasaVelLibrary];
             cyFileType5.Loaders.Add(new Torvolio.BrasaVelLibrary.Loader());
             cyFileType5.Writers.Add(new Torvolio.BrasaVelLibrary.Writer());
 
-            var cyFileType6 = IOManager.IORegistry[CyFileType.CyObjectGroup];
+            var cyFileType6 = IOManager.IORegistry[CyFileType.ObjectGroups];
             cyFileType6.Loaders.Add(new ObjectGroupLoader());
             cyFileType6.Writers.Add(new ObjectGroupWriter());
 
@@ -491,7 +602,7 @@ namespace Torvolio.ZenlaFen
             try
             {
                 viewerPipe = new ManagedPipe("CyViewerTransfer",
-                    ManagedPipe.ManagedPipeType.MessageType, ManagedPipe.BlockingMode.Wait, 4096);
+                    ManagedPipe.ManagedPipeType.MessageBased, ManagedPipe.BlockingMode.ServerBlocking, 4096);
                 viewerPipe.Open();
 
                 // Serves one client at a time: wait for it, read one message, disconnect, repeat.
@@ -503,13 +614,13 @@ namespace Torvolio.ZenlaFen
                     if (receivedString != null)
                     {
                         // The text is handed over in a field. The posted window message with
-                        // pipeMessageId tells the UI thread to read it.
-                        pipeMessage = receivedString;
+                        // m_viewerInteropMessage tells the UI thread to read it.
+                        m_draggedObjectBitmapFilename = receivedString;
                         // Invoke runs the post on the UI thread, where the window handle is read.
                         // This thread waits until that is done.
                         Invoke((MethodInvoker) delegate
                         {
-                            User32Api.PostMessage(Handle, pipeMessageId, 1, 0);
+                            User32Api.PostMessage(Handle, m_viewerInteropMessage, 1, 0);
                         });
                     }
 

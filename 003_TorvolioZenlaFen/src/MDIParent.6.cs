@@ -596,7 +596,7 @@ namespace Torvolio.ZenlaFen
             IOManager.WriteFavPaths(cyCfgCat);
 
             //DockManager
-            string fileString = System.IO.Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.User, true), "DockManager.xml");
+            string fileString = System.IO.Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true), "DockManager.xml");
         }
 
         private void SaveToolbars(CyConfigCategory cyCfgCat)

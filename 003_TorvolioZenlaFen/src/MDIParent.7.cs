@@ -2,18 +2,13 @@ using System;
 using System.Drawing;
 using System.IO;
 using System.Windows.Forms;
-using Torvolio.ZenlaFen.Forms;
-using Torvolio.ZenlaFen.Forms.ToolPanel;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Properties;
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
 using Torvolio.DalbeNia;
-using Torvolio.CyGUI.Utilities;
 using Torvolio.CyMath;
 using Torvolio.CyPlugIn;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.LicenseClasses;
 using Infragistics.Win.UltraWinToolbars;
 
 namespace Torvolio.ZenlaFen

@@ -8,12 +8,9 @@ using Torvolio.CyCore;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyCatalog;
 using Torvolio.CaltaRa;
-using Torvolio.CyCatalog.Public;
-using Torvolio.CyCore.Public;
 using Torvolio.CyPlugIn;
 using Torvolio.CyVisu.Public;
 using Torvolio.DalbeNia;
-using Torvolio.DalbeNia.Public;
 using Torvolio.CyMath;
 using Infragistics.Win;
 
@@ -96,7 +93,7 @@ namespace Torvolio.ZenlaFen
                   }
                   else
                      // Inclined
-                     if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.Inclined)
+                     if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.Inklined)
                      {
                         // Tool keys are matched literally against the keys defined on the toolbar,
                         // so a key renamed there must be renamed here as well.
@@ -120,7 +117,7 @@ namespace Torvolio.ZenlaFen
                         }
                         else
                            //Texture
-                           if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.TextureMapping)
+                           if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.GouraudTextured)
                            {
                               V_tool = V_displayMenu.Tools["DispGTex"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                               if (V_tool != null)
@@ -164,7 +161,7 @@ namespace Torvolio.ZenlaFen
                if (V_displayMenu != null)
                {
                   // Background color
-                  if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.Color)
+                  if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.SingleColor)
                   {
                      V_tool = V_displayMenu.Tools["BackColor"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                      if (V_tool != null)
@@ -175,7 +172,7 @@ namespace Torvolio.ZenlaFen
                   }
                   else
                      // Background gradient
-                     if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.Gradient)
+                     if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.GradientColors)
                      {
                         V_tool = V_displayMenu.Tools["BackGradient"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                         if (V_tool != null)
@@ -186,7 +183,7 @@ namespace Torvolio.ZenlaFen
                      }
                      else
                         // Back pic upper corner
-                        if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapUC)
+                        if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageStretch)
                         {
                            V_tool = V_displayMenu.Tools["BackPic"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                            if (V_tool != null)
@@ -197,7 +194,7 @@ namespace Torvolio.ZenlaFen
                         }
                         else
                            // Background pic tile
-                           if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapTile)
+                           if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageTile)
                            {
                               V_tool = V_displayMenu.Tools["BackPicTile"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                               if (V_tool != null)
@@ -208,7 +205,7 @@ namespace Torvolio.ZenlaFen
                            }
                            else
                               // Background pic center
-                              if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapCenter)
+                              if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageCenter)
                               {
                                  V_tool = V_displayMenu.Tools["BackPicCenter"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                                  if (V_tool != null)
@@ -219,7 +216,7 @@ namespace Torvolio.ZenlaFen
                               }
                               else
                                  // Background pic environment
-                                 if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapEnvironment)
+                                 if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageEnvMap)
                                  {
                                     V_tool = V_displayMenu.Tools["BackPicEnvironment"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                                     if (V_tool != null)
@@ -353,11 +350,11 @@ namespace Torvolio.ZenlaFen
          this.catalog.RootDirectory = GlobalConfig.CatalogPath;
          // Each catalog sub-folder is the default path registered for its file type, resolved
          // against the catalog root assigned just above.
-         this.catalog.ObjectsDirectory = IOManager.IORegistry[CyFileType.CyObjectFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.TexturesDirectory = IOManager.IORegistry[CyFileType.CyTextureFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.MaterialsDirectory = IOManager.IORegistry[CyFileType.CyMaterialFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.Graphics2DDirectory = IOManager.IORegistry[CyFileType.CyGraphics2DFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.ObjectGroupsDirectory = IOManager.IORegistry[CyFileType.CyObjectGroupFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.ObjectsDirectory = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.TexturesDirectory = IOManager.IORegistry[CyFileType.Texture].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.MaterialsDirectory = IOManager.IORegistry[CyFileType.Material].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.Graphics2DDirectory = IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.ObjectGroupsDirectory = IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
 
          //-------------------------------
          this.catalog.AECDirectory = GlobalConfig.AECPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
@@ -382,26 +379,26 @@ namespace Torvolio.ZenlaFen
          V_tempStatusPanel.SizingMode = Infragistics.Win.UltraWinStatusBar.PanelSizingMode.Spring;
          // The panels are kept in fields so that other code can place controls in these
          // ControlContainer panels.
-         this.coordinatePanel = V_tempStatusPanel;
+         this.m_statusBarPaneMessage = V_tempStatusPanel;
 
          // Create the grid panel
          V_tempStatusPanel = this.statusBar.Panels.Add(Infragistics.Win.UltraWinStatusBar.PanelStyle.ControlContainer);
          V_tempStatusPanel.SizingMode = Infragistics.Win.UltraWinStatusBar.PanelSizingMode.Fixed;
          // The same fixed width is used for the grid, snap and mode panels.
          V_tempStatusPanel.Width = 80;
-         this.gridPanel = V_tempStatusPanel;
+         this.m_statusBarCoordX = V_tempStatusPanel;
 
          // Create the snap panel
          V_tempStatusPanel = this.statusBar.Panels.Add(Infragistics.Win.UltraWinStatusBar.PanelStyle.ControlContainer);
          V_tempStatusPanel.SizingMode = Infragistics.Win.UltraWinStatusBar.PanelSizingMode.Fixed;
          V_tempStatusPanel.Width = 80;
-         this.snapPanel = V_tempStatusPanel;
+         this.m_statusBarCoordY = V_tempStatusPanel;
 
          // Create the mode panel
          V_tempStatusPanel = this.statusBar.Panels.Add(Infragistics.Win.UltraWinStatusBar.PanelStyle.ControlContainer);
          V_tempStatusPanel.SizingMode = Infragistics.Win.UltraWinStatusBar.PanelSizingMode.Fixed;
          V_tempStatusPanel.Width = 80;
-         this.modePanel = V_tempStatusPanel;
+         this.m_statusBarCoordZ = V_tempStatusPanel;
 
 
 

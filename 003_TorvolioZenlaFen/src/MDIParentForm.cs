@@ -8,7 +8,6 @@ using System.Timers;
 using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Licensing;
-using Torvolio.CyCore.Section;
 using Torvolio.CyCore.Update;
 using Torvolio.DalbeNia;
 using Torvolio.PrilaZo;
@@ -43,7 +42,6 @@ namespace Torvolio.ZenlaFen
             Application.InitializeCoreTools();
             Application.InitializePlugIns();
 
-            CreateStatusPanels();
             ConfigureTabbedMdi();
             Application.ReadGlobalDefaults();
             IOManager.UpdateSupportedFileTypes();
@@ -108,16 +106,16 @@ namespace Torvolio.ZenlaFen
                 }
 
                 string mainFileName = null;
-                // Search for main (XFLR file)
+                // Search for main (document file)
                 foreach (string s in cmdLineFileNames)
                 {
                     // If IOManager is not initialized, no command-line file is opened.
                     if (IOManager.IsInitialized ==false)
                         break;
 
-                    // Only the first file accepted by the XFLR5 handler is opened. Any other files
+                    // Only the first file accepted by the document handler is opened. Any other files
                     // are ignored.
-                    if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.XFLR5].IsSupportedFileType(s))
+                    if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Document].IsSupportedFileType(s))
                     {
                         mainFileName = s;
                         break;
@@ -319,9 +317,9 @@ namespace Torvolio.ZenlaFen
             string fileName = Util.GetDragDropFileName(e.Data);
             try
             {
-                // The copy cursor is shown only for files the XFLR5 handler accepts. If the lookup
+                // The copy cursor is shown only for files the document handler accepts. If the lookup
                 // throws, the name is cleared, and an empty name also clears droppedFilePath.
-                if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.XFLR5].IsSupportedFileType(fileName))
+                if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Document].IsSupportedFileType(fileName))
                     e.Effect = DragDropEffects.Copy;
                 else
                     e.Effect = DragDropEffects.None;
@@ -332,8 +330,7 @@ namespace Torvolio.ZenlaFen
             }
             finally
             {
-                if (String.IsNullOrEmpty(fileName))
-                    droppedFilePath = null;
+                droppedFilePath = String.IsNullOrEmpty(fileName) ? null : fileName;
             }
         }
 

@@ -13,6 +13,10 @@ using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CyCatalog.Addresses;
 using Torvolio.CyCatalog.Design;
 using Torvolio.CyCatalog.ProducerCatalog;
+using ProducerCatalogDataHandler = Torvolio.CyCatalog.ProducerCatalogHandler;
+using ProducerCatalogQueryHandler = Torvolio.CyCatalog.ProducerCatalog.PCCategoriesHandler;
+using ProducerCatalogCategoryInformation = Torvolio.CyCatalog.ProducerCatalog.PCCategoryInformation;
+using Unzip = Torvolio.CyCatalog.ProducerCatalog.PCZipFileHandler;
 
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
@@ -631,7 +635,7 @@ namespace Torvolio.CyCatalog
 			// 
 			this._CatalogListView.AutoUpdate = true;
 			this._CatalogListView.BorderStyle = System.Windows.Forms.BorderStyle.None;
-			this._CatalogListView.CatalogView = Torvolio.CyGUI.Controls.CatalogViewType.LargeIcon;
+			this._CatalogListView.CatalogView = Torvolio.CyGUI.Controls.CatalogViewType.LargeItems;
 			this._CatalogListView.DisplayFilter = null;
 			resources.ApplyResources(this._CatalogListView, "catListView");
 			this._CatalogListView.HideSelection = false;
@@ -769,7 +773,7 @@ namespace Torvolio.CyCatalog
 					_CatalogListView.InvokeDirUp();
 					break;
 				case "AECElements":
-					currentCategoryType = CatalogCategoryType.AEC;
+					currentCategoryType = CatalogCategoryType.AECElements;
 					UpdateListView();
 					if (SystemConfig.IsDwmCompositionEnabled)
 					{
@@ -860,12 +864,12 @@ namespace Torvolio.CyCatalog
 					// Checked already holds the state after this click.
 					if (((StateButtonTool)_ToolbarsManager.Tools["smallIcons"]).Checked)
 					{
-						_CatalogListView.CatalogView = CatalogViewType.SmallIcon;
+						_CatalogListView.CatalogView = CatalogViewType.SmallItems;
 						producerListView.View = View.SmallIcon;
 					}
 					else
 					{
-						_CatalogListView.CatalogView = CatalogViewType.LargeIcon;
+						_CatalogListView.CatalogView = CatalogViewType.LargeItems;
 						producerListView.View = View.LargeIcon;
 					}
 
@@ -1156,7 +1160,7 @@ namespace Torvolio.CyCatalog
 
 				productPathsNames[ 8 ] = value;
         // update our tree if this value was changed
-        if ( currentCategoryType == CatalogCategoryType.AEC )
+        if ( currentCategoryType == CatalogCategoryType.AECElements )
           UpdateListView();
       }
 		}
@@ -1274,7 +1278,7 @@ namespace Torvolio.CyCatalog
       for (var i = 0; i < pathlist.Count; i++)
       {
         PathListItem pathListItem = pathlist[i];
-        if ( pathListItem.LocationType != PathLocation.InvalidPath )
+        if ( pathListItem.LocationType != PathLocation.HiddenPath )
         {
           ButtonTool sharedSubTool ;
           // Menu entry keys are the menu key plus the list index, e.g. "Objects0", "Objects2".
@@ -1377,17 +1381,17 @@ namespace Torvolio.CyCatalog
 
       // A suppressed dialog also suppresses FileExecuted for that file.
       if ( ( ( suppressedDialogFlags & SuppressedDialogFlags.Material ) == SuppressedDialogFlags.Material ) &&
-        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.cyMaterial ) )
+        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.Material ) )
       {
         return ;
       }
       if ( ( ( suppressedDialogFlags & SuppressedDialogFlags.Object ) == SuppressedDialogFlags.Object ) &&
-        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.cyObject ) )
+        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.Object ) )
       {
         return ;
       }
       if ( ( ( suppressedDialogFlags & SuppressedDialogFlags.Textures ) == SuppressedDialogFlags.Textures ) &&
-        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.cyTexture ) )
+        ( IOManager.GetTypeOfFile( e.Item.FileName ) == CyFileType.Image ) )
       {
         return ;
       }
@@ -1422,7 +1426,7 @@ namespace Torvolio.CyCatalog
 
 			// In AEC folders the menu depends on whether ".cyg" files are loadable there. The
 			// object menu is assigned only when no context menu is set yet.
-			if (currentCategoryType == CatalogCategoryType.AEC)
+			if (currentCategoryType == CatalogCategoryType.AECElements)
 			{
 				if (_CatalogListView.FilterList.IncludesExtension(".cyg"))
 				{
@@ -1502,10 +1506,10 @@ namespace Torvolio.CyCatalog
 			    case CatalogTreeNodeType.Product:
 				    treeView1_ProductDoubleClick((CatalogTreeNodeProduct) selectedTag, selectedNode);
 				    break;
-			    case CatalogTreeNodeType.Info:
+			    case CatalogTreeNodeType.Presentation:
 				    treeView1_InfoFileDoubleClick((CatalogTreeNodeInfo) selectedTag, selectedNode);
 				    break;
-			    case CatalogTreeNodeType.Inet:
+			    case CatalogTreeNodeType.Information:
 				    treeView1_InetFileDoubleClick((CatalogTreeNodeProducer) selectedTag, selectedNode);
 				    break;
 			    default:
@@ -1551,7 +1555,7 @@ namespace Torvolio.CyCatalog
 			    else
 			    {
 				    var tinfo = new CatalogTreeNodeInfo();
-				    tinfo.NodeType = CatalogTreeNodeType.Info;
+				    tinfo.NodeType = CatalogTreeNodeType.Presentation;
 				    tinfo.PreviewDescription = ResourceHelper.GetString("strNoEntriesAvailableShort");
 
 				    availableProducts = new TreeNode();
@@ -1599,7 +1603,7 @@ namespace Torvolio.CyCatalog
 					else
 					{
               var tinfo = new CatalogTreeNodeInfo() ;
-              tinfo.NodeType = CatalogTreeNodeType.Info ;
+              tinfo.NodeType = CatalogTreeNodeType.Presentation ;
               tinfo.PreviewDescription = ResourceHelper.GetString("strNoEntriesAvailableShort") ;
 
               availableProductCategories = new ArrayList() ;
@@ -1646,13 +1650,13 @@ namespace Torvolio.CyCatalog
         // category.
         switch ( catalogTreeNodeProduct.ProductType )
         {
-          case CyFileType.cyObject:
+          case CyFileType.Object:
             currentCategoryType = CatalogCategoryType.Objects;
 	            break;
-          case CyFileType.cyTexture:
+          case CyFileType.Image:
             currentCategoryType = CatalogCategoryType.Textures;
 	            break;
-          case CyFileType.cyMaterial:
+          case CyFileType.Material:
             currentCategoryType = CatalogCategoryType.Materials;
 	            break;
         }
@@ -2042,13 +2046,13 @@ namespace Torvolio.CyCatalog
       {
         // Only this error code is logged. The message box is shown for every Win32Exception.
         if (e.ErrorCode == -2147467259)
-					Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.Exception);
+					Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.ExceptionCaught);
         MessageBox.Show(e.Message);
       }
       catch (Exception e)
       {
 		    MessageBox.Show(e.Message);
-				Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.Exception);
+				Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.ExceptionCaught);
 		  }
 		}
 
@@ -2159,7 +2163,7 @@ namespace Torvolio.CyCatalog
       if ( pcDataHandler == null )
         pcDataHandler = new ProducerCatalogDataHandler( GlobalConfig.DatabasePath ) ;
 
-      if ( node.CategoryType == CatalogTreeNodeCategoryType.Vicabo )
+      if ( node.CategoryType == CatalogTreeNodeCategoryType.ExternalDefined )
       {
         // Node has been constructed from Vicabo Info
         var vState = (ProducerCatalogCategoryInformation) ( (CatalogTreeNode) node ).AdvancedDataContainer;
@@ -2190,7 +2194,7 @@ namespace Torvolio.CyCatalog
           _ProducerCatalogTreeView.ShowNodeListForParentNode( vProducts, tn, true ) ;
         }
       }
-      else if ( node.CategoryType == CatalogTreeNodeCategoryType.Standard )
+      else if ( node.CategoryType == CatalogTreeNodeCategoryType.CatalogIncluded )
       {
         ArrayList entries = pcDataHandler.GetItemsForCategory( node, pcCurrentFilter );
         _ProducerCatalogTreeView.ShowNodeListForParentNode(entries, tn, true);
@@ -2295,7 +2299,7 @@ namespace Torvolio.CyCatalog
         foreach ( ProducerCatalogCategoryInformation pcCI in source )
         {
           var info = new CatalogTreeNodeCategory();
-          info.CategoryType = CatalogTreeNodeCategoryType.Vicabo;
+          info.CategoryType = CatalogTreeNodeCategoryType.ExternalDefined;
 			    info.NodeType = CatalogTreeNodeType.Category;
           info.PreviewDescription = pcCI.CategoryDescription;
           info.CategoryDBID = pcCI.CategoryID;
@@ -2375,7 +2379,7 @@ namespace Torvolio.CyCatalog
     private void ShowCatalogItem(string fileName, string text, List<CatalogListViewItem> items = null)
     {
       CyFileType fileType = IOManager.GetTypeOfFile( fileName );
-      if ( fileType == CyFileType.cyObject )
+      if ( fileType == CyFileType.Object )
       {
         var infoObject = new InfoObject( fileName, text, items );
         if ( infoObject.ShowDialog() == DialogResult.OK )
@@ -2385,7 +2389,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoObject.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.cyTexture )
+      else if ( fileType == CyFileType.Image )
       {
         ProducerCatalogDataHandler.GetImageData( Path.GetDirectoryName( fileName ) );
         var infoTexture = new InfoTexture( fileName, text, _CatalogListView.GetCurrentImageData( _CatalogListView, fileName ), items,
@@ -2396,7 +2400,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoTexture.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.cyMaterial )
+      else if ( fileType == CyFileType.Material )
       {
         // The material dialog is owned by Parent.Parent and has no item list, so only a reload
         // follows.
@@ -2405,7 +2409,7 @@ namespace Torvolio.CyCatalog
           _CatalogListView.UpdateListView();
         }
       }
-      else if ( fileType == CyFileType.cySymbol )
+      else if ( fileType == CyFileType.Graphics2D )
       {
         var infoSymbol = new InfoSymbol( fileName, text, items );
         if ( infoSymbol.ShowDialog() == DialogResult.OK )
@@ -2413,7 +2417,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoSymbol.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.cyObjectGroup )
+      else if ( fileType == CyFileType.ObjectGroups )
       {
         var infoGroup = new InfoGroup( fileName, text, items );
         if ( infoGroup.ShowDialog() == DialogResult.OK )
@@ -2421,7 +2425,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoGroup.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.cyRailing )
+      else if ( fileType == CyFileType.Railings )
       {
         var infoRailing = new InfoRailing( fileName, text, items );
         if ( infoRailing.ShowDialog() == DialogResult.OK )
@@ -2429,7 +2433,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoRailing.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.cyFence )
+      else if ( fileType == CyFileType.Fences )
       {
         var infoFences = new InfoFences( fileName, text, items );
         if ( infoFences.ShowDialog() == DialogResult.OK )
@@ -2455,26 +2459,26 @@ namespace Torvolio.CyCatalog
     /// </summary>
     private void ShowProductDetails(CatalogTreeNodeProduct node, TreeNode tn = null)
     {
-      if ( node.ProductType == CyFileType.cyObject )
+      if ( node.ProductType == CyFileType.Object )
       {
         new InfoObject( node.AssemblyDrawingPath, string.Empty, tn ).ShowDialog();
         return ;
       }
-      if ( node.ProductType == CyFileType.cyTexture )
+      if ( node.ProductType == CyFileType.Image )
       {
         var infoTexture = new InfoTexture( node.AssemblyDrawingPath, (IProductDetails) node, _CatalogListView.GetCurrentImageData( producerListView, node.AssemblyDrawingPath ) );
         infoTexture.ImageDataChanged += infoTexture_ImageDataChanged;
         infoTexture.ShowDialog();
         return ;
       }
-      if ( node.ProductType == CyFileType.cyMaterial )
+      if ( node.ProductType == CyFileType.Material )
       {
         if ( ( (CyDialogObject) new MaterialHandler( node.AssemblyDrawingPath ) ).ShowDialog( CyCore.Application.MDIWindow, MaterialDialogCreateFlags ) == DialogResult.OK )
         {
           _CatalogListView.UpdateListView();
         }
       }
-      else if ( node.ProductType == CyFileType.cySymbol )
+      else if ( node.ProductType == CyFileType.Graphics2D )
       {
         new InfoSymbol( node.AssemblyDrawingPath, string.Empty, tn ).ShowDialog();
       }
@@ -2487,7 +2491,7 @@ namespace Torvolio.CyCatalog
         case CatalogCategoryType.Objects:
           ContextMenu = objectContextMenu;
           break;
-        case CatalogCategoryType.AEC:
+        case CatalogCategoryType.AECElements:
           if ( _CatalogListView.FilterList.IncludesExtension( ".cyg" ) )
             ContextMenu = objectContextMenu;
           else
@@ -2650,7 +2654,7 @@ namespace Torvolio.CyCatalog
       else
       {
         _ToolbarsManager.Tools[ "AECElements" ].SharedProps.Visible = true;
-        ( (StateButtonTool) _ToolbarsManager.Tools[ "AECElements" ] ).Checked = currentCategoryType == CatalogCategoryType.AEC;
+        ( (StateButtonTool) _ToolbarsManager.Tools[ "AECElements" ] ).Checked = currentCategoryType == CatalogCategoryType.AECElements;
       }
       UpdateCategoryMenuTool( "Objects", CatalogToolbarFlags.NoObjects, CatalogCategoryType.Objects );
       UpdateCategoryMenuTool( "Textures", CatalogToolbarFlags.NoTextures, CatalogCategoryType.Textures );
@@ -2695,20 +2699,20 @@ namespace Torvolio.CyCatalog
     /// </summary>
     private void OpenFile()
     {
-      CyFileType fileType = CyFileType.cyUnknown;
+      CyFileType fileType = CyFileType.Unknown;
       switch ( currentCategoryType )
       {
         case CatalogCategoryType.Objects:
-        case CatalogCategoryType.AEC:
-          fileType = CyFileType.cyObject;
+        case CatalogCategoryType.AECElements:
+          fileType = CyFileType.Object;
           break;
         case CatalogCategoryType.Graphics2D:
-          fileType = CyFileType.cySymbol;
+          fileType = CyFileType.Graphics2D;
           break;
       }
 
       // Only objects, AEC elements and symbols can be opened this way.
-      if ( fileType == CyFileType.cyObject || fileType == CyFileType.cySymbol )
+      if ( fileType == CyFileType.Object || fileType == CyFileType.Graphics2D )
       {
         var openDialog = new CyOpenFileDialog( fileType, IOManager.IORegistry[ fileType ].Loaders );
         if ( openDialog.ShowDialog( this ) == DialogResult.OK )
@@ -2726,7 +2730,7 @@ namespace Torvolio.CyCatalog
 
     private bool IsOpenFileSupported()
     {
-      return currentCategoryType == CatalogCategoryType.Objects || currentCategoryType == CatalogCategoryType.AEC || currentCategoryType == CatalogCategoryType.Graphics2D;
+      return currentCategoryType == CatalogCategoryType.Objects || currentCategoryType == CatalogCategoryType.AECElements || currentCategoryType == CatalogCategoryType.Graphics2D;
     }
 
     private FileTypeDescriptionList GetFilterListDescriptions()
@@ -2734,22 +2738,22 @@ namespace Torvolio.CyCatalog
       switch ( currentCategoryType )
       {
         case CatalogCategoryType.Objects:
-        case CatalogCategoryType.AEC:
-          return IOManager.IORegistry[ CyFileType.cyObject ].LoadableFileTypes;
+        case CatalogCategoryType.AECElements:
+          return IOManager.IORegistry[ CyFileType.Object ].LoadableFileTypes;
         case CatalogCategoryType.Textures:
         case CatalogCategoryType.Backgrounds:
-        case CatalogCategoryType.BumpMaps:
-          return IOManager.IORegistry[ CyFileType.cyTexture ].LoadableFileTypes;
+        case CatalogCategoryType.NormalMaps:
+          return IOManager.IORegistry[ CyFileType.Image ].LoadableFileTypes;
         case CatalogCategoryType.Materials:
-          return IOManager.IORegistry[ CyFileType.cyMaterial ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.Material ].LoadableFileTypes;
         case CatalogCategoryType.Projects:
-          return IOManager.IORegistry[ CyFileType.cyProject ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.Document ].LoadableFileTypes;
         case CatalogCategoryType.Graphics2D:
-          return IOManager.IORegistry[ CyFileType.cySymbol ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.Graphics2D ].LoadableFileTypes;
         case CatalogCategoryType.ObjectGroups:
-          return IOManager.IORegistry[ CyFileType.cyObjectGroup ].LoadableFileTypes;
-        case CatalogCategoryType.Profiles:
-          return IOManager.IORegistry[ CyFileType.cyProfile ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.ObjectGroups ].LoadableFileTypes;
+        case CatalogCategoryType.Railings:
+          return IOManager.IORegistry[ CyFileType.Railings ].LoadableFileTypes;
         // Categories without a registered loader type get no filter list.
         default:
           return null;

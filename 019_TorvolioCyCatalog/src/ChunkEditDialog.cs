@@ -24,7 +24,7 @@ namespace Torvolio.CyCatalog
 		{
 		}
 
-		public ChunkEditDialog(string path) : base(DialogCreateFlags.AppFlags)
+		public ChunkEditDialog(string path) : base(DialogCreateFlags.None)
 		{
 			InitializeComponent();
 
@@ -73,7 +73,7 @@ namespace Torvolio.CyCatalog
 			// open the object file and add object to preview
 			if(System.IO.Path.GetExtension(m_ObjectFile) == ".cyo")
 			{
-				ObjectGroupLoader pogLoader = IOManager.IORegistry[CyFileType.ObjectGroup].FindLoaderByExtension(m_ObjectFile) as ObjectGroupLoader;
+				ObjectGroupLoader pogLoader = IOManager.IORegistry[CyFileType.ObjectGroups].FindLoaderByExtension(m_ObjectFile) as ObjectGroupLoader;
 				PersistentObjectGroup pog = null;
 				if(pogLoader != null)
 				{
@@ -577,11 +577,11 @@ namespace Torvolio.CyCatalog
 	        this.m_Preview.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(236)))), ((int)(((byte)(233)))), ((int)(((byte)(216)))));
 	        this.m_Preview.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
 	        this.m_Preview.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-	        this.m_Preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.VerticalColor;
+	        this.m_Preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
 	        this.m_Preview.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
 	        this.m_Preview.BackpicURL = "";
 	        this.m_Preview.CurrentObject = null;
-	        this.m_Preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.ShadedWired;
+	        this.m_Preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
 	        resources.ApplyResources(this.m_Preview, "previewControl");
 	        this.m_Preview.DrawSnapGhost = true;
 	        this.m_Preview.FixedLineColor = System.Drawing.Color.Black;
@@ -599,7 +599,7 @@ namespace Torvolio.CyCatalog
 	        this.m_Preview.Ortho = false;
 	        this.m_Preview.PhiPsiLocked = false;
 	        this.m_Preview.PickRadius = 7.5;
-	        this.m_Preview.RayAntialias = Torvolio.Preview.AntialiasMode.Mode2X;
+	        this.m_Preview.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
 	        this.m_Preview.ShowFaceNormals = false;
 	        this.m_Preview.ShowVertexNormals = false;
 	        this.m_Preview.SnapEditing = false;
@@ -610,7 +610,7 @@ namespace Torvolio.CyCatalog
 	        this.m_Preview.SnapPointsVisible = false;
 	        this.m_Preview.SnapPointTransparency = 0.25;
 	        this.m_Preview.SnapRadius = 0.3;
-	        this.m_Preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
+	        this.m_Preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
 	        this.m_Preview.TextureBasePath = "";
 	        this.m_Preview.UIEnabled = true;
 	        this.m_Preview.ViewLocked = false;
@@ -640,7 +640,7 @@ namespace Torvolio.CyCatalog
 	        this.m_numDepth.LabelWidth = 24;
 	        resources.ApplyResources(this.m_numDepth, "numDepth");
 	        this.m_numDepth.Name = "numDepth";
-	        this.m_numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Float;
+	        this.m_numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 	        // 
 	        // m_numHeight
 	        // 
@@ -649,7 +649,7 @@ namespace Torvolio.CyCatalog
 	        this.m_numHeight.LabelWidth = 24;
 	        resources.ApplyResources(this.m_numHeight, "numHeight");
 	        this.m_numHeight.Name = "numHeight";
-	        this.m_numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Float;
+	        this.m_numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 	        // 
 	        // m_numWidth
 	        // 
@@ -658,7 +658,7 @@ namespace Torvolio.CyCatalog
 	        this.m_numWidth.LabelWidth = 24;
 	        resources.ApplyResources(this.m_numWidth, "numWidth");
 	        this.m_numWidth.Name = "numWidth";
-	        this.m_numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Float;
+	        this.m_numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 	        // 
 	        // m_lblPathValue
 	        // 

@@ -90,7 +90,7 @@ namespace Torvolio.CyCatalog
 		/// <summary>Initializes a new instance of the <see cref="ChunkEditDialogGroups"/> class.</summary>
 		/// <param name="path">Thepath to the file that contains the chunks to edit.</param>
 		public ChunkEditDialogGroups(string path)
-			: base(DialogCreateFlags.Nosearch | DialogCreateFlags.Postop | DialogCreateFlags.Preview) {
+			: base(DialogCreateFlags.Preview3DButton) {
 			InitializeComponent();
 			this.Icon = VersionResources.AppIcon;
 			DataPath = path;
@@ -130,7 +130,7 @@ namespace Torvolio.CyCatalog
 		protected override void OnInitDialog(object sender, CyInitDialogEventArgs e) {
 			objectFile = new TorvolioFile();
 			objectFile.Read(DataPath);
-			ObjectGroupLoader loader = IOManager.IORegistry[CyFileType.CyGroup].FindLoaderByExtension(DataPath) as ObjectGroupLoader;
+			ObjectGroupLoader loader = IOManager.IORegistry[CyFileType.ObjectGroups].FindLoaderByExtension(DataPath) as ObjectGroupLoader;
 			PersistentObjectGroup result = null;
 			// Without a group loader for the extension nothing is previewed and the size fields
 			// keep their defaults, while chunk editing still works on objectFile.
@@ -505,11 +505,11 @@ namespace Torvolio.CyCatalog
 			this.previewControl.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(236)))), ((int)(((byte)(233)))), ((int)(((byte)(216)))));
 			this.previewControl.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
 			this.previewControl.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-			this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Simple;
+			this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
 			this.previewControl.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
 			this.previewControl.BackpicURL = "";
 			this.previewControl.CurrentObject = null;
-			this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.SmoothShaded;
+			this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
 			resources.ApplyResources(this.previewControl, "previewControl");
 			this.previewControl.DrawSnapGhost = true;
 			this.previewControl.FixedLineColor = System.Drawing.Color.Black;
@@ -527,7 +527,7 @@ namespace Torvolio.CyCatalog
 			this.previewControl.Ortho = false;
 			this.previewControl.PhiPsiLocked = false;
 			this.previewControl.PickRadius = 7.5;
-			this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Medium;
+			this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
 			this.previewControl.ShowFaceNormals = false;
 			this.previewControl.ShowVertexNormals = false;
 			this.previewControl.SnapEditing = false;
@@ -538,7 +538,7 @@ namespace Torvolio.CyCatalog
 			this.previewControl.SnapPointsVisible = false;
 			this.previewControl.SnapPointTransparency = 0.25D;
 			this.previewControl.SnapRadius = 0.3D;
-			this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
+			this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
 			this.previewControl.TextureBasePath = "";
 			this.previewControl.UIEnabled = true;
 			this.previewControl.ViewLocked = false;
@@ -566,7 +566,7 @@ namespace Torvolio.CyCatalog
 			this.numDepth.LabelWidth = 24;
 			resources.ApplyResources(this.numDepth, "numDepth");
 			this.numDepth.Name = "numDepth";
-			this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// numHeight
 			// 
@@ -575,7 +575,7 @@ namespace Torvolio.CyCatalog
 			this.numHeight.LabelWidth = 24;
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// numWidth
 			// 
@@ -584,7 +584,7 @@ namespace Torvolio.CyCatalog
 			this.numWidth.LabelWidth = 24;
 			resources.ApplyResources(this.numWidth, "numWidth");
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblPathValue
 			// 

@@ -34,7 +34,7 @@ namespace Torvolio.CyCatalog
 
 
     public EditFolderDialog() :
-      base(DialogCreateFlags.NoContextHelpButton)
+      base(DialogCreateFlags.None)
     {
       InitializeComponent();
     }
@@ -170,14 +170,14 @@ namespace Torvolio.CyCatalog
       // A nested call made while a transfer is running returns Abort instead of transferring
       // again.
       if (updatingDialogData) {
-        return UpdateDialogDataResult.Abort;
+        return UpdateDialogDataResult.NoOperation;
       }
       updatingDialogData = true;
       UpdateDialogDataResult result;
       if (updateDialogData) {
         // from dialog to data
 
-        result = UpdateDialogDataResult.CollectValues;
+        result = UpdateDialogDataResult.DataValidated;
       }
       else {
         // from data to dialog
@@ -186,7 +186,7 @@ namespace Torvolio.CyCatalog
         picPreview.Image = _image;
         picPreview.Refresh();
         
-        result = UpdateDialogDataResult.PutValues;
+        result = UpdateDialogDataResult.DialogUpdated;
       }
       updatingDialogData = false;
       return result;

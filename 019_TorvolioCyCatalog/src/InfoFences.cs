@@ -13,6 +13,7 @@ using Torvolio.CyVisu.Public;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
+using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
 using Torvolio.CyVisu.Files;
 using Torvolio.Preview;
 
@@ -67,7 +68,7 @@ namespace Torvolio.CyCatalog
       private TreeNode treeNode;
 
       public InfoFences() :
-         base(CyGUI.Base.DialogCreateFlags.Default)
+         base(CyGUI.Base.DialogCreateFlags.None)
       {
          InitializeComponent();
          Icon = VersionResources.AppIcon;
@@ -77,7 +78,7 @@ namespace Torvolio.CyCatalog
 
       public InfoFences(string fileName, string internalName,
          TreeNode treeNode = null) :
-         base(CyGUI.Base.DialogCreateFlags.Default)
+         base(CyGUI.Base.DialogCreateFlags.None)
       {
          InitializeComponent();
 
@@ -92,7 +93,7 @@ namespace Torvolio.CyCatalog
 
       public InfoFences(string fileName, string internalName,
          List<CatalogListViewItem> itemCollection = null) :
-         base(CyGUI.Base.DialogCreateFlags.Default)
+         base(CyGUI.Base.DialogCreateFlags.None)
       {
          InitializeComponent();
 
@@ -134,14 +135,14 @@ namespace Torvolio.CyCatalog
          // write the combo value back before the editor is filled.
          if( updatingDialogData )
          {
-            return UpdateDialogDataResult.Ok;
+            return UpdateDialogDataResult.NoOperation;
          }
 
          // With no loaded object there is nothing to read or write, so the caller is told the
          // update failed.
          if( prvControl.CurrentObject == null )
          {
-            return UpdateDialogDataResult.Failed;
+            return UpdateDialogDataResult.DataInvalid;
          }
 
          updatingDialogData = true;
@@ -164,7 +165,7 @@ namespace Torvolio.CyCatalog
                   }
                }
 
-               result = UpdateDialogDataResult.Settings;
+               result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -180,12 +181,12 @@ namespace Torvolio.CyCatalog
                   }
                }
 
-               result = UpdateDialogDataResult.Data;
+               result = UpdateDialogDataResult.DialogUpdated;
             }
 
             // The default height only applies in automatic drop mode; in every other mode the
             // editor is greyed out.
-            numDefaultZ.Enabled = (DropMode)cboDropMode.SelectedItem == DropMode.Automatic;
+            numDefaultZ.Enabled = (DropMode)cboDropMode.SelectedItem == DropMode.Fixed;
 
             return result;
          }
@@ -416,7 +417,7 @@ namespace Torvolio.CyCatalog
 
          //Fence muss vorher geladen werden
          ILoaderPreviewNodeProvider previewNodeLoader =
-            IOManager.IORegistry[CyFileType.Visu].FindLoaderByExtension(fileName)
+            IOManager.IORegistry[CyFileType.Fences].FindLoaderByExtension(fileName)
             as ILoaderPreviewNodeProvider;
 
          // Without a preview loader for the file extension the previous object stays in the
@@ -615,7 +616,7 @@ namespace Torvolio.CyCatalog
          this.prvControl.BackgroundTopColor = System.Drawing.Color.FromArgb(0, 0, 102, 0);
          this.prvControl.BackpicURL = "";
          this.prvControl.CurrentObject = null;
-         this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Textured;
+         this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
          resources.ApplyResources(this.prvControl, "prvControl");
          this.prvControl.DrawSnapGhost = true;
          this.prvControl.FixedLineColor = System.Drawing.Color.Black;
@@ -633,7 +634,7 @@ namespace Torvolio.CyCatalog
          this.prvControl.Ortho = false;
          this.prvControl.PhiPsiLocked = false;
          this.prvControl.PickRadius = 7.5D;
-         this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Normal;
+         this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
          this.prvControl.ShowFaceNormals = false;
          this.prvControl.ShowVertexNormals = false;
          this.prvControl.SnapEditing = false;
@@ -644,7 +645,7 @@ namespace Torvolio.CyCatalog
          this.prvControl.SnapPointsVisible = false;
          this.prvControl.SnapPointTransparency = 0.25D;
          this.prvControl.SnapRadius = 0.3D;
-         this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
+         this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
          this.prvControl.TextureBasePath = "";
          this.prvControl.UIEnabled = true;
          this.prvControl.ViewLocked = false;

@@ -8,6 +8,7 @@ namespace Torvolio.CyCatalog
     using Torvolio.CyCore.Serialization;
     using Torvolio.CyGUI.Base;
     using Torvolio.CyGUI.Controls;
+using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
     using Torvolio.CyMath;
     using Torvolio.PrilaZo;
     using Torvolio.PrilaZo.IO;
@@ -241,7 +242,7 @@ namespace Torvolio.CyCatalog
         /// Initializes a new instance of the <see cref="InfoGroup" /> class.
         /// </summary>
         public InfoGroup()
-            : base(DialogCreateFlags.DisableResizing | DialogCreateFlags.ApplyTORVOLIOSkin)
+            : base(DialogCreateFlags.None)
         {
             this.InitializeComponent();
             this.Icon = VersionResources.AppIcon;
@@ -256,7 +257,7 @@ namespace Torvolio.CyCatalog
         /// <param name="internalName">The internal name.</param>
         /// <param name="treeNode">The tree node.</param>
         public InfoGroup(string fileName, string internalName, TreeNode treeNode = null)
-            : base(DialogCreateFlags.DisableResizing | DialogCreateFlags.ApplyTORVOLIOSkin)
+            : base(DialogCreateFlags.None)
         {
             this.InitializeComponent();
             if (treeNode != null)
@@ -275,7 +276,7 @@ namespace Torvolio.CyCatalog
         /// <param name="internalName">The internal name.</param>
         /// <param name="itemCollection">The item collection.</param>
         public InfoGroup(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null)
-            : base(DialogCreateFlags.DisableResizing | DialogCreateFlags.ApplyTORVOLIOSkin)
+            : base(DialogCreateFlags.None)
         {
             this.InitializeComponent();
 
@@ -337,12 +338,12 @@ namespace Torvolio.CyCatalog
             // dialog stuck ignoring updates.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             if (this.torvolioPreview.CurrentObject == null)
             {
-                return UpdateDialogDataResult.NoData;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             this.updatingDialogData = true;
@@ -366,7 +367,7 @@ namespace Torvolio.CyCatalog
                         }
                     }
 
-                    result = UpdateDialogDataResult.DialogDataUpdated;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
@@ -382,13 +383,13 @@ namespace Torvolio.CyCatalog
                         }
                     }
 
-                    result = UpdateDialogDataResult.ControlsUpdated;
+                    result = UpdateDialogDataResult.DialogUpdated;
                 }
 
                 // The default height only has an effect in Flush mode, so the editor is enabled
                 // only for Flush. This runs in both directions so the state follows every drop
                 // mode change.
-                this.numDefaultZ.Enabled = (Torvolio.CyVisu.Public.DropMode)this.cboDropMode.SelectedItem == Torvolio.CyVisu.Public.DropMode.Flush;
+                this.numDefaultZ.Enabled = (Torvolio.CyVisu.Public.DropMode)this.cboDropMode.SelectedItem == Torvolio.CyVisu.Public.DropMode.Fixed;
             }
             finally
             {
@@ -415,7 +416,7 @@ namespace Torvolio.CyCatalog
             // Control values are pushed into the object first, so that the comparison below sees
             // the user's latest choice.
             this.UpdateDialogData(true);
-            DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Snap;
+            DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Floor;
             double newDefaultZ = 0.0;
             if (this.torvolioPreview.CurrentObject != null)
             {
@@ -549,11 +550,11 @@ namespace Torvolio.CyCatalog
             this.torvolioPreview.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.torvolioPreview.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))), 0);
             this.torvolioPreview.BackgroundLowColor = System.Drawing.Color.FromArgb(0, 102, 0, 0);
-            this.torvolioPreview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
+            this.torvolioPreview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
             this.torvolioPreview.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), 0);
             this.torvolioPreview.BackpicURL = "";
             this.torvolioPreview.CurrentObject = null;
-            this.torvolioPreview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Solid;
+            this.torvolioPreview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
             resources.ApplyResources(this.torvolioPreview, "prvControl");
             this.torvolioPreview.DrawSnapGhost = true;
             this.torvolioPreview.FixedLineColor = System.Drawing.Color.Black;
@@ -571,7 +572,7 @@ namespace Torvolio.CyCatalog
             this.torvolioPreview.Ortho = false;
             this.torvolioPreview.PhiPsiLocked = false;
             this.torvolioPreview.PickRadius = 7.5D;
-            this.torvolioPreview.RayAntialias = Torvolio.Preview.AntialiasMode.Oversample_2_Times;
+            this.torvolioPreview.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
             this.torvolioPreview.ShowFaceNormals = false;
             this.torvolioPreview.ShowVertexNormals = false;
             this.torvolioPreview.SnapEditing = false;
@@ -582,7 +583,7 @@ namespace Torvolio.CyCatalog
             this.torvolioPreview.SnapPointsVisible = false;
             this.torvolioPreview.SnapPointTransparency = 0.25D;
             this.torvolioPreview.SnapRadius = 0.3D;
-            this.torvolioPreview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapAll;
+            this.torvolioPreview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
             this.torvolioPreview.TextureBasePath = "";
             this.torvolioPreview.UIEnabled = true;
             this.torvolioPreview.ViewLocked = false;
@@ -641,7 +642,7 @@ namespace Torvolio.CyCatalog
             this.numDefaultZ.MaxValue = 1000D;
             this.numDefaultZ.MinValue = -1000D;
             this.numDefaultZ.Name = "numDefaultZ";
-            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
+            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numDepth
             // 
@@ -650,7 +651,7 @@ namespace Torvolio.CyCatalog
             this.numDepth.LabelWidth = 24;
             resources.ApplyResources(this.numDepth, "numDepth");
             this.numDepth.Name = "numDepth";
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numHeight
             // 
@@ -659,7 +660,7 @@ namespace Torvolio.CyCatalog
             this.numHeight.LabelWidth = 24;
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numWidth
             // 
@@ -668,7 +669,7 @@ namespace Torvolio.CyCatalog
             this.numWidth.LabelWidth = 24;
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblPathValue
             // 
@@ -937,7 +938,7 @@ namespace Torvolio.CyCatalog
             this.UpdateDialogData(true);
             if (this.torvolioPreview.CurrentObject != null)
             {
-                DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Snap;
+                DropMode newDropMode = Torvolio.CyVisu.Public.DropMode.Floor;
                 double newDefaultZ = 0.0;
 
                 newDropMode = this.torvolioPreview.CurrentObject.DropMode;
@@ -975,7 +976,7 @@ namespace Torvolio.CyCatalog
             // adjust dialog icon
             this.Icon = VersionResources.AppIcon;
 
-            ObjectGroupLoader objectLoader = IOManager.IORegistry[CyFileType.Group].FindLoaderByExtension(fileName) as ObjectGroupLoader;
+            ObjectGroupLoader objectLoader = IOManager.IORegistry[CyFileType.ObjectGroups].FindLoaderByExtension(fileName) as ObjectGroupLoader;
             PersistentObjectGroup pog = null;
             if (objectLoader != null)
             {

@@ -11,7 +11,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
-using static Torvolio.CyGUI.Controls.CatalogTreeView;
+using Torvolio.CyGUI.Controls.CatalogTreeView;
 
 namespace Torvolio.CyCatalog
 {
@@ -67,7 +67,7 @@ namespace Torvolio.CyCatalog
     /// <summary>
     /// XOR toggles ApplyResources relative to the default creation flags.
     /// </summary>
-    public InfoObject() : base(DialogCreateFlags.Default ^ DialogCreateFlags.ApplyResources)
+    public InfoObject() : base(DialogCreateFlags.None)
     {
       InitializeComponent();
       this.Icon = VersionResources.AppIcon;
@@ -77,7 +77,7 @@ namespace Torvolio.CyCatalog
     /// <summary>
     /// Constructor.
     /// </summary>
-    public InfoObject(string fileName, string internalName, TreeNode treeNode = null) : base(DialogCreateFlags.Default ^ DialogCreateFlags.ApplyResources)
+    public InfoObject(string fileName, string internalName, TreeNode treeNode = null) : base(DialogCreateFlags.None)
     {
       InitializeComponent();
 
@@ -92,7 +92,7 @@ namespace Torvolio.CyCatalog
       Start(fileName, internalName);
     }
 
-    public InfoObject(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.Default ^ DialogCreateFlags.ApplyResources)
+    public InfoObject(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.None)
     {
       InitializeComponent();
 
@@ -226,10 +226,10 @@ namespace Torvolio.CyCatalog
       // here. This guard stops that nested call from writing the half-updated controls back to the
       // object.
       if (updatingDialogData)
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
 
       if (_preview.CurrentObject == null)
-        return UpdateDialogDataResult.Cancel;
+        return UpdateDialogDataResult.NoOperation;
 
       updatingDialogData = true;
 
@@ -245,7 +245,7 @@ namespace Torvolio.CyCatalog
               _preview.CurrentObject.DefaultZ = (numDefaultZ.Value + (0.5 * _initial_size.z));
           }
 
-          result = UpdateDialogDataResult.OK;
+          result = UpdateDialogDataResult.DataValidated;
         }
         else // Member to control.
         {
@@ -256,12 +256,12 @@ namespace Torvolio.CyCatalog
               numDefaultZ.Value = (_preview.CurrentObject.DefaultZ) - (0.5 * _initial_size.z);
           }
 
-          result = UpdateDialogDataResult.Changed;
+          result = UpdateDialogDataResult.DialogUpdated;
         }
 
         // The default height only applies when the object is placed at the cursor, so the editor
         // is disabled for every other mode.
-        numDefaultZ.Enabled = ((DropMode)cboDropMode.SelectedItem == DropMode.DM_CURSOR);
+        numDefaultZ.Enabled = ((DropMode)cboDropMode.SelectedItem == DropMode.Fixed);
       }
       finally
       {
@@ -282,7 +282,7 @@ namespace Torvolio.CyCatalog
       {
         // Pulls the last edits into the object before the change test.
         UpdateDialogData(true);
-        DropMode drop_mode = DropMode.DM_STICK;
+        DropMode drop_mode = DropMode.Floor;
         double z_pos = 0.0;
         if (_preview.CurrentObject != null)
         {
@@ -553,11 +553,11 @@ namespace Torvolio.CyCatalog
       this._preview.BackgroundColor = System.Drawing.Color.FromArgb(255, 255, 255);
       this._preview.BackgroundHighColor = System.Drawing.Color.FromArgb(127, 127, 255, 0);
       this._preview.BackgroundLowColor = System.Drawing.Color.FromArgb(0, 102, 0, 0);
-      this._preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
+      this._preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
       this._preview.BackgroundTopColor = System.Drawing.Color.FromArgb(0, 0, 102, 0);
       this._preview.BackpicURL = "";
       this._preview.CurrentObject = null;
-      this._preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Textured;
+      this._preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
       resources.ApplyResources(this._preview, "prvControl");
       this._preview.DrawSnapGhost = true;
       this._preview.FixedLineColor = System.Drawing.Color.Black;
@@ -575,7 +575,7 @@ namespace Torvolio.CyCatalog
       this._preview.Ortho = false;
       this._preview.PhiPsiLocked = false;
       this._preview.PickRadius = 7.5D;
-      this._preview.RayAntialias = Torvolio.Preview.AntialiasMode.Normal;
+      this._preview.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
       this._preview.ShowFaceNormals = false;
       this._preview.ShowVertexNormals = false;
       this._preview.SnapEditing = false;
@@ -586,7 +586,7 @@ namespace Torvolio.CyCatalog
       this._preview.SnapPointsVisible = false;
       this._preview.SnapPointTransparency = 0.25D;
       this._preview.SnapRadius = 0.3D;
-      this._preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
+      this._preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
       this._preview.TextureBasePath = "";
       this._preview.UIEnabled = true;
       this._preview.ViewLocked = false;

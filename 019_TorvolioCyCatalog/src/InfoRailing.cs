@@ -1,6 +1,7 @@
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
+using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
@@ -70,8 +71,7 @@ namespace Torvolio.CyCatalog
         /// Konstruktor
         /// </summary>
         public InfoRailing()
-            : base(DialogCreateFlags.SizableBounds
-            | DialogCreateFlags.UseCurrentAppIcon)
+            : base(DialogCreateFlags.SizableArrow)
         {
             InitializeComponent();
             this.Icon = VersionResources.AppIcon;
@@ -87,8 +87,7 @@ namespace Torvolio.CyCatalog
         /// <param name="internalName">Bezeichner</param>
         /// <param name="treeNode">Knoten für die Navigation</param>
         public InfoRailing(string fileName, string internalName, TreeNode treeNode = null)
-            : base(DialogCreateFlags.SizableBounds
-            | DialogCreateFlags.UseCurrentAppIcon)
+            : base(DialogCreateFlags.SizableArrow)
         {
             InitializeComponent();
             // Without a tree node the navigation buttons keep their designer state, and clicking
@@ -108,8 +107,7 @@ namespace Torvolio.CyCatalog
         /// <param name="internalName"></param>
         /// <param name="itemCollection"></param>
         public InfoRailing(string fileName, string internalName, List<CatalogListViewItem> itemCollection = null)
-            : base(DialogCreateFlags.SizableBounds
-            | DialogCreateFlags.UseCurrentAppIcon)
+            : base(DialogCreateFlags.SizableArrow)
         {
             InitializeComponent();
 
@@ -159,14 +157,14 @@ namespace Torvolio.CyCatalog
             // values back to the object.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             // Without a loaded object there is nothing to read or write; callers get Error and the
             // controls keep their values.
             if (this.prvControl.CurrentObject == null)
             {
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             this.updatingDialogData = true;
@@ -191,7 +189,7 @@ namespace Torvolio.CyCatalog
                         }
                     }
 
-                    retVal = UpdateDialogDataResult.FromControl;
+                    retVal = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
@@ -201,7 +199,7 @@ namespace Torvolio.CyCatalog
 
                         if (this.worldExtends != null)
                         {
-                            // Inverse of the conversion in the FromControl branch: the centre
+                            // Inverse of the conversion in the control-to-object branch: the centre
                             // DefaultZ minus half the world height gives the base shown to the
                             // user, so a load and save round-trip keeps the value.
                             this.numDefaultZ.Value = this.prvControl.CurrentObject.DefaultZ - 0.5 * this.worldExtends.z;
@@ -209,12 +207,12 @@ namespace Torvolio.CyCatalog
 
                     }
 
-                    retVal = UpdateDialogDataResult.FromObject;
+                    retVal = UpdateDialogDataResult.DialogUpdated;
                 }
 
                 // The base height is only editable in ObjectSnap mode; every other drop mode
                 // ignores it, so the editor is greyed out.
-                this.numDefaultZ.Enabled = (DropMode)this.cboDropMode.SelectedItem == DropMode.ObjectSnap ? true : false;
+                this.numDefaultZ.Enabled = (DropMode)this.cboDropMode.SelectedItem == DropMode.Fixed ? true : false;
 
 
                 return retVal;
@@ -244,7 +242,7 @@ namespace Torvolio.CyCatalog
             // what the user last set.
             UpdateDialogData(true);
 
-            DropMode actualDropMode = DropMode.World;
+            DropMode actualDropMode = DropMode.Floor;
             double actualDefaultZ = 0d;
 
             if (this.prvControl.CurrentObject != null)
@@ -446,7 +444,7 @@ namespace Torvolio.CyCatalog
             this.Icon = VersionResources.AppIcon;
             // Only loaders that can supply a preview node are used; otherwise the preview and
             // currentFileName keep the previous object.
-            ILoaderPreviewNodeProvider obj = IOManager.IORegistry[CyFileType.Cg2FileExtension3]
+            ILoaderPreviewNodeProvider obj = IOManager.IORegistry[CyFileType.Railings]
                 .FindLoaderByExtension(fileName) as ILoaderPreviewNodeProvider;
 
             if (obj != null)
@@ -646,11 +644,11 @@ namespace Torvolio.CyCatalog
             this.prvControl.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.prvControl.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))), ((int)(((byte)(0)))));
             this.prvControl.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
-            this.prvControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.HighQuality;
+            this.prvControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
             this.prvControl.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
             this.prvControl.BackpicURL = "";
             this.prvControl.CurrentObject = null;
-            this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Shaded;
+            this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
             this.prvControl.DrawSnapGhost = true;
             this.prvControl.FixedLineColor = System.Drawing.Color.Black;
             this.prvControl.FixedLines = false;
@@ -667,7 +665,7 @@ namespace Torvolio.CyCatalog
             this.prvControl.Ortho = false;
             this.prvControl.PhiPsiLocked = false;
             this.prvControl.PickRadius = 7.5D;
-            this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Default;
+            this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
             this.prvControl.ShowFaceNormals = false;
             this.prvControl.ShowVertexNormals = false;
             this.prvControl.SnapEditing = false;
@@ -678,7 +676,7 @@ namespace Torvolio.CyCatalog
             this.prvControl.SnapPointsVisible = false;
             this.prvControl.SnapPointTransparency = 0.25D;
             this.prvControl.SnapRadius = 0.3D;
-            this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.Vertex;
+            this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints;
             this.prvControl.TextureBasePath = "";
             this.prvControl.UIEnabled = true;
             this.prvControl.ViewLocked = false;
@@ -717,7 +715,7 @@ namespace Torvolio.CyCatalog
             this.numDepth.Editable = false;
             this.numDepth.LabelWidth = 24;
             this.numDepth.Name = "numDepth";
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numHeight
             // 
@@ -726,7 +724,7 @@ namespace Torvolio.CyCatalog
             this.numHeight.Editable = false;
             this.numHeight.LabelWidth = 24;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numWidth
             // 
@@ -735,7 +733,7 @@ namespace Torvolio.CyCatalog
             this.numWidth.Editable = false;
             this.numWidth.LabelWidth = 24;
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblPathValue
             // 
@@ -887,7 +885,7 @@ namespace Torvolio.CyCatalog
             this.numDefaultZ.MaxValue = 1000D;
             this.numDefaultZ.MinValue = -1000D;
             this.numDefaultZ.Name = "numDefaultZ";
-            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
+            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblDefaultZ
             // 

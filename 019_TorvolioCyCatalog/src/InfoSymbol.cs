@@ -59,8 +59,7 @@ namespace Torvolio.CyCatalog
         /// Standardkonstruktor.
         /// </summary>
         public InfoSymbol()
-            : base(DialogCreateFlags.Buttons_Cancel_OK |
-            DialogCreateFlags.Showing_Images)
+            : base(DialogCreateFlags.None)
         {
             InitializeComponent();
             Icon = VersionResources.AppIcon;
@@ -71,8 +70,7 @@ namespace Torvolio.CyCatalog
         /// </summary>
         /// <param name="fileName">Der Dateiname des Symbols.</param>
         /// <param name="treeNode">Der übergebene TreeNode.</param>
-        public InfoSymbol(string fileName, string internalName, TreeNode treeNode) : base(DialogCreateFlags.Buttons_Cancel_OK |
-            DialogCreateFlags.Showing_Images)
+        public InfoSymbol(string fileName, string internalName, TreeNode treeNode) : base(DialogCreateFlags.None)
         {
             InitializeComponent();
             Icon = VersionResources.AppIcon;
@@ -93,8 +91,7 @@ namespace Torvolio.CyCatalog
         /// </summary>
         /// <param name="fileName">Der Dateiname des Symbols.</param>
         /// <param name="itemCollection">Die ItemCollection enthält die nur Items des aktiven Katalogs.</param>
-        public InfoSymbol(string fileName, string internalName, List<CatalogListViewItem> itemCollection) : base(DialogCreateFlags.Buttons_Cancel_OK |
-            DialogCreateFlags.Showing_Images)
+        public InfoSymbol(string fileName, string internalName, List<CatalogListViewItem> itemCollection) : base(DialogCreateFlags.None)
         {
             InitializeComponent();
             Icon = VersionResources.AppIcon;
@@ -147,17 +144,17 @@ namespace Torvolio.CyCatalog
         /// <returns></returns>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            // This re-entrancy guard returns NoErrors when the method is called again while an
+            // This re-entrancy guard returns NoOperation when the method is called again while an
             // update is running.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoErrors;
+                return UpdateDialogDataResult.NoOperation;
 
             this.updatingDialogData = true;
 
-            // When updateDialogData is false the result is TextChanged, and when it is true the
-            // result is ImageChanged.
-            UpdateDialogDataResult result = (!updateDialogData ? UpdateDialogDataResult.TextChanged :
-                                                     UpdateDialogDataResult.ImageChanged);
+            // When updateDialogData is false the result is DialogUpdated, and when it is true the
+            // result is DataValidated.
+            UpdateDialogDataResult result = (!updateDialogData ? UpdateDialogDataResult.DialogUpdated :
+                                                     UpdateDialogDataResult.DataValidated);
 
             this.updatingDialogData = false;
 
@@ -183,7 +180,7 @@ namespace Torvolio.CyCatalog
                     PersistentSymbol symbol = null;
                     // The loader is chosen by the file extension. If the registered loader is not
                     // a SymbolLoader, the cast yields null and nothing is loaded.
-                    SymbolLoader sl = IOManager.IORegistry[CyFileType.Symbol].FindLoaderByExtension(this.fileName) as SymbolLoader;
+                    SymbolLoader sl = IOManager.IORegistry[CyFileType.Graphics2D].FindLoaderByExtension(this.fileName) as SymbolLoader;
 
                     if (sl != null)
                         symbol = sl.LoadSymbol(this.fileName);
@@ -413,7 +410,7 @@ namespace Torvolio.CyCatalog
             this.numHeight.LabelWidth = 24;
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numWidth
             // 
@@ -422,7 +419,7 @@ namespace Torvolio.CyCatalog
             this.numWidth.LabelWidth = 24;
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblPathValue
             // 

@@ -33,7 +33,7 @@ public partial class InfoTexture : CyDialog
     /// <summary>
     /// Initializes a new instance of the Torvolio.CyCatalog.InfoTexture class.
     /// </summary>
-    public InfoTexture() : base(DialogCreateFlags.Cancel | DialogCreateFlags.Ok)
+    public InfoTexture() : base(DialogCreateFlags.None)
     {
         this.InitializeComponent();
         this.Icon = VersionResources.AppIcon;
@@ -61,7 +61,7 @@ public partial class InfoTexture : CyDialog
     /// <param name="internalName">The internal texture name (if there is one).</param>
     /// <param name="imageDatabaseObject">The image data object from which internal values (width, height...) shall be read.</param>
     /// <param name="itemCollection">The collection of all items to where the navigation buttons shall skip.</param>
-    public InfoTexture(string fileName, string internalName, ImageData imageDatabaseObject, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.Cancel | DialogCreateFlags.Ok)
+    public InfoTexture(string fileName, string internalName, ImageData imageDatabaseObject, List<CatalogListViewItem> itemCollection = null) : base(DialogCreateFlags.None)
     {
         var localFileName = fileName;
 
@@ -118,7 +118,7 @@ public partial class InfoTexture : CyDialog
         // change events that call back into this method.
         if (updatingDialogData)
         {
-            return UpdateDialogDataResult.None;
+            return UpdateDialogDataResult.NoOperation;
         }
         updatingDialogData = true;
 
@@ -134,7 +134,7 @@ public partial class InfoTexture : CyDialog
                 m_EditImageData.Width = numWidth.Value;
             }
 
-            updateDialogDataResult = UpdateDialogDataResult.Saved;
+            updateDialogDataResult = UpdateDialogDataResult.DataValidated;
         }
         else
         {
@@ -145,7 +145,7 @@ public partial class InfoTexture : CyDialog
                 numWidth.Value = m_EditImageData.Width;
             }
 
-            updateDialogDataResult = UpdateDialogDataResult.Initialized;
+            updateDialogDataResult = UpdateDialogDataResult.DialogUpdated;
         }
 
         updatingDialogData = false;

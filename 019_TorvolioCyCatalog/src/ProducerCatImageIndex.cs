@@ -1,6 +1,3 @@
-using Torvolio.CyCatalog.Chunks.Tree;
-using Torvolio.CyCatalog.Types;
-using Torvolio.CyCatalog.Win;
 
 namespace Torvolio.CyCatalog
 {

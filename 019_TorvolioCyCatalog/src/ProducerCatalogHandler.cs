@@ -1001,11 +1001,11 @@ namespace Torvolio.CyCatalog
 			{
 				CatalogTreeNodeCategory theCategoryNode = new CatalogTreeNodeCategory();
 
-				theCategoryNode.NodeType			= CatalogTreeNodeType.CATEGORY_LIST;
+				theCategoryNode.NodeType			= CatalogTreeNodeType.Category;
                 theCategoryNode.PreviewDescription = item.Current.GetAttribute(this.strNameAttribute,"");
 				theCategoryNode.RootDirectory		= directoryName;
                 theCategoryNode.CategoryDBID = item.Current.GetAttribute(this.strPiIDAttribute, "");
-				theCategoryNode.CategoryType		= CatalogTreeNodeCategoryType.CATEGORY_LIST;
+				theCategoryNode.CategoryType		= CatalogTreeNodeCategoryType.CatalogIncluded;
 
 				return theCategoryNode;
 			}
@@ -1024,7 +1024,7 @@ namespace Torvolio.CyCatalog
 			{
 				CatalogTreeNodeProduct theAssemblyNode = new CatalogTreeNodeProduct();
 
-				theAssemblyNode.NodeType                = CatalogTreeNodeType.ASSEMBLY_LIST;
+				theAssemblyNode.NodeType                = CatalogTreeNodeType.Product;
                 theAssemblyNode.PreviewDescription      = item.Current.GetAttribute(this.strNameAttribute, "");
 				theAssemblyNode.RootDirectory			= directoryName;
                 theAssemblyNode.AssemblyDBID			= item.Current.GetAttribute(this.strPiIDAttribute, "");
@@ -1180,7 +1180,7 @@ namespace Torvolio.CyCatalog
 						// Filter.Type is tested as a bit flag, so the minimum and maximum checks
 						// can each apply on their own or together. Both checks share the one "add"
 						// flag, so failing either one drops the producer.
-						if((filter.Type & CatalogFilterEnum.ProducerMinPostalCode) == CatalogFilterEnum.ProducerMinPostalCode)
+						if((filter.Type & ProducerFilterType.LowerPostalCode) == ProducerFilterType.LowerPostalCode)
 						{
 							// Compares postal codes character by character, from the left. The
 							// first position where they differ decides: a higher producer digit
@@ -1205,7 +1205,7 @@ namespace Torvolio.CyCatalog
 								}
 							}
 						}
-						if((filter.Type & CatalogFilterEnum.ProducerMaxPostalCode) == CatalogFilterEnum.ProducerMaxPostalCode)
+						if((filter.Type & ProducerFilterType.UpperPostalCode) == ProducerFilterType.UpperPostalCode)
 						{
 							// This is the mirror of the lower-bound check. Example: upper bound
 							// "49" against "4800" passes at position 1, and "5000" fails at

@@ -11,6 +11,8 @@ using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
 using Torvolio.CyCatalog.ProducerCatalog;
+using DBProducer = Torvolio.CyCatalog.ProducerCatalog.PCCategoriesHandler;
+using CategoryData = Torvolio.CyCatalog.ProducerCatalog.PCCategoryInformation;
 
 
 namespace Torvolio.CyCatalog

@@ -11,8 +11,9 @@ using Infragistics.Win.UltraWinTree;
 using Torvolio.CyGUI.Controls.CatalogTreeView;
 using Infragistics.Win.UltraWinEditors;
 using Torvolio.CyCatalog.ProducerCatalog;
-using Torvolio.CyCatalog.Data.Entity;
-using Torvolio.CyCatalog.Data.Db;
+using CategoryDescriptionDatabaseModel = Torvolio.CyCatalog.ProducerCatalog.PCCategoryInformation;
+using ProdukttextDB = Torvolio.CyCatalog.ProducerCatalog.PCCategoriesHandler;
+using ProducerDB = Torvolio.CyCatalog.ProducerCatalogHandler;
 
 namespace Torvolio.CyCatalog
 {
@@ -742,7 +743,7 @@ namespace Torvolio.CyCatalog
                             _producers.Remove(e.TreeNode.Tag);
                         }
                         // Saves the whole favourites list after every change.
-                        ProducerDB.setBevorzugteProducer(_producers);
+                        ProducerDB.SetPreferredCompanies(_producers);
                     }
                 }
             }

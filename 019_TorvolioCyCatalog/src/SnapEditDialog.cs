@@ -76,7 +76,7 @@ namespace Torvolio.CyCatalog
         /// The path names the object that is loaded into the preview and is also where OK saves it.
         /// </summary>
         public SnapEditDialog(string path)
-            : base(CyGUI.Base.DialogCreateFlags.Statusbar | CyGUI.Base.DialogCreateFlags.MaximizeButton)
+            : base(CyGUI.Base.DialogCreateFlags.None)
         {
             this.InitializeComponent();
             this.objectPath = path;
@@ -217,7 +217,7 @@ namespace Torvolio.CyCatalog
 
         private void OnViewClick(object sender, System.EventArgs e)
         {
-            CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.MaximizeButton);
+            CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.None);
             // Changes are applied to the preview only on OK.
             if (System.Windows.Forms.DialogResult.OK == cyListDialog.ShowDialog(this, this.visuSettings))
             {
@@ -295,15 +295,15 @@ namespace Torvolio.CyCatalog
             // that lead back to this method.
             if (this.updatingDialogData)
             {
-                return Torvolio.CyGUI.Base.UpdateDialogDataResult.None;
+                return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
             }
             this.updatingDialogData = true;
             Torvolio.CyGUI.Base.UpdateDialogDataResult updateDialogDataResult;
             // true means the caller wants values taken from the controls. Nothing here is
-            // editable, so it only reports ChildExchanged.
+            // editable, so it only reports DataValidated.
             if (updateDialogData)
             {
-                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.ChildExchanged;
+                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -317,7 +317,7 @@ namespace Torvolio.CyCatalog
                     this.snapPoints.Add(vector3);
                 }
                 this.FillSnapPointList();
-                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.Internal;
+                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
             }
             this.UpdateButtons();
             this.updatingDialogData = false;
@@ -395,11 +395,11 @@ namespace Torvolio.CyCatalog
             this.previewControl.BackgroundColor = System.Drawing.Color.FromArgb(236, 233, 216, 255);
             this.previewControl.BackgroundHighColor = System.Drawing.Color.FromArgb(127, 127, 255, 0);
             this.previewControl.BackgroundLowColor = System.Drawing.Color.FromArgb(0, 102, 0, 0);
-            this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
+            this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
             this.previewControl.BackgroundTopColor = System.Drawing.Color.FromArgb(0, 0, 102, 0);
             this.previewControl.BackpicURL = "";
             this.previewControl.CurrentObject = null;
-            this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Shaded;
+            this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
             componentResourceManager.ApplyResources(this.previewControl, "previewControl");
             this.previewControl.DrawSnapGhost = true;
             this.previewControl.FixedLineColor = System.Drawing.Color.Black;
@@ -416,7 +416,7 @@ namespace Torvolio.CyCatalog
             this.previewControl.Ortho = false;
             this.previewControl.PhiPsiLocked = false;
             this.previewControl.PickRadius = 7.5;
-            this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Standard;
+            this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
             this.previewControl.ShowFaceNormals = false;
             this.previewControl.ShowVertexNormals = false;
             this.previewControl.SnapEditing = false;
@@ -427,7 +427,7 @@ namespace Torvolio.CyCatalog
             this.previewControl.SnapPointsVisible = false;
             this.previewControl.SnapPointTransparency = 0.25;
             this.previewControl.SnapRadius = 0.3;
-            this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapPointsChecked | Torvolio.CyVisu.Public.SnapFlags.SnapPoints | Torvolio.CyVisu.Public.SnapFlags.SnapEdgeChecked | Torvolio.CyVisu.Public.SnapFlags.SnapEdge;
+            this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnEdges | Torvolio.CyVisu.Public.SnapFlags.SnapOnEdges;
             this.previewControl.TextureBasePath = "";
             this.previewControl.UIEnabled = true;
             this.previewControl.Zoom = 100.0;
@@ -464,21 +464,21 @@ namespace Torvolio.CyCatalog
             componentResourceManager.ApplyResources(this.numDepth, "numDepth");
             this.numDepth.Name = "numDepth";
             this.numDepth.Value = 1.0;
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Floating;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numHeight.BackColor = System.Drawing.Color.Transparent;
             this.numHeight.Editable = false;
             this.numHeight.LabelWidth = 24;
             componentResourceManager.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
             this.numHeight.Value = 1.0;
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Floating;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numWidth.BackColor = System.Drawing.Color.Transparent;
             this.numWidth.Editable = false;
             this.numWidth.LabelWidth = 24;
             componentResourceManager.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1.0;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Floating;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.lblPathValue.BackColor = System.Drawing.Color.Transparent;
             this.lblPathValue.ForeColor = System.Drawing.SystemColors.ControlText;
             componentResourceManager.ApplyResources(this.lblPathValue, "lblPathValue");

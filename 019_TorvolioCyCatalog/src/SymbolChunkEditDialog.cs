@@ -12,7 +12,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V2D.Objects;
 
 using Torvolio.CyCatalog.ChunkData;
 
@@ -69,7 +68,7 @@ namespace Torvolio.CyCatalog
     #region SymbolChunkEditDialog(string path)
 
     public SymbolChunkEditDialog( string path )
-      : base( DialogCreateFlags.Buttons_OkCancel | DialogCreateFlags.Maximizable | DialogCreateFlags.Resizable )
+      : base( DialogCreateFlags.SizableArrow )
       {
       this.InitializeComponent();
 
@@ -668,7 +667,7 @@ namespace Torvolio.CyCatalog
       this.numHeight.LabelWidth = 24;
       resources.ApplyResources(this.numHeight, "numHeight");
       this.numHeight.Name = "numHeight";
-      this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+      this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
       // 
       // numWidth
       // 
@@ -677,7 +676,7 @@ namespace Torvolio.CyCatalog
       this.numWidth.LabelWidth = 24;
       resources.ApplyResources(this.numWidth, "numWidth");
       this.numWidth.Name = "numWidth";
-      this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+      this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
       // 
       // lblPathValue
       // 
@@ -789,7 +788,7 @@ namespace Torvolio.CyCatalog
       {
       // The loader is chosen by the file's extension, so only extensions registered for symbol
       // files show a preview. If no loader matches, the view stays empty.
-      IGraphics2DLoader loader = IOManager.IORegistry[CyFileType.Symbol].FindLoaderByExtension( strSymbolFileName ) as IGraphics2DLoader;
+      IGraphics2DLoader loader = IOManager.IORegistry[CyFileType.Graphics2D].FindLoaderByExtension( strSymbolFileName ) as IGraphics2DLoader;
       if( loader != null )
         {
         SymbolLoader symbolLoader = loader as SymbolLoader;

@@ -4,33 +4,33 @@ using System.ComponentModel;
 using System.Collections;
 using System.Drawing;
 using System.Windows.Forms;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Collections;
-using Brivelin.PrilaZo.Threading;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Collections;
-using Brivelin.CyPlugIn;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Guides;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyCore.Text;
-using Brivelin.CyCore.Sections;
-using Brivelin.CyCore.Measurement;
-using Brivelin.CyCore.Measuring;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Editing.Wizards;
-using Brivelin.CyCore.Serialization;
-using Brivelin.CyCore.Printing;
-using Brivelin.CyCore.Settings;
-using Brivelin.CyGUI.Dialogs;
-using Brivelin.CyCore.V2D;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Collections;
+using Torvolio.PrilaZo.Threading;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyPlugIn;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Guides;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.Text;
+using Torvolio.CyCore.Sections;
+using Torvolio.CyCore.Measurement;
+using Torvolio.CyCore.Measuring;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Editing.Wizards;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyCore.Printing;
+using Torvolio.CyCore.Settings;
+using Torvolio.CyGUI.Dialogs;
+using Torvolio.CyCore.V2D;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	/// <summary>
 	/// Part of the framework
@@ -134,7 +134,7 @@ namespace Brivelin.CyCore
 				{
 					// Any failure while building the title falls back to the bare caption so the
 					// window always has a title.
-					Brivelin.PrilaZo.Logging.Log(null, ex.StackTrace, Brivelin.PrilaZo.LoggingType.Error);
+					Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, Torvolio.PrilaZo.LoggingType.Error);
 
 					return VersionResources.Caption;
 				}
@@ -608,6 +608,32 @@ namespace Brivelin.CyCore
 		}
 
 		/// <summary>
+		/// Raised once the start of the application is done (after the scene manager started).
+		/// </summary>
+		public static event EventHandler AppInitialized;
+
+		/// <summary>
+		/// Called by the main window at the end of the start: raises <see cref="AppInitialized"/>.
+		/// </summary>
+		public static void OnAppInitialized()
+		{
+			EventHandler handler = AppInitialized;
+			if (handler != null)
+			{
+				handler(null, EventArgs.Empty);
+			}
+		}
+
+		/// <summary>
+		/// The folder the object catalog shows (set by the catalog when it changes folder).
+		/// </summary>
+		public static string CurrentCatalogObjectPath
+		{
+			get;
+			set;
+		}
+
+		/// <summary>
 		/// Initializes tools that affect application targets outside the core assembly
 		/// </summary>
 		public static void InitializeCoreTools()
@@ -860,7 +886,7 @@ namespace Brivelin.CyCore
 				// only if that fails does the second call run.
 				if (!iBaseProps.ReadDefaults(new CyDialogDefaultsEventArgs(baseProps, false)))
 				{
-					iBaseProps.ReadDefaults(new CyDialogDefaultsEventArgs(baseProps));
+					iBaseProps.ReadDefaults(new CyDialogDefaultsEventArgs(baseProps, true));
 				}
 			}
 			// Registration order is kept, and duplicates are not checked here.
@@ -1252,9 +1278,9 @@ namespace Brivelin.CyCore
 					{
 						_activeDoc = activeView.Document;
 
-						docManager.Fire_OnActivateDocument(new DocumentEventArgs(_activeDoc));
+						docManager.OnActiveDocumentChanged(new DocumentEventArgs(_activeDoc));
 					}
-					docManager.Fire_OnActivateView(new ViewEventArgs(activeView));
+					docManager.OnActiveViewChanged(new ViewEventArgs(activeView));
 				}
 			}
 		}
@@ -1293,7 +1319,7 @@ namespace Brivelin.CyCore
 				// prompt is shown here instead.
 				if (view.Document.VisibleViewCount == 1)
 				{
-					if (DocumentManager.TestCloseDocument(MDIWindow, view.Document)
+					if (DocumentManager.ShowSaveChanges(MDIWindow, view.Document)
 						== DialogResult.Cancel)
 					{
 						eventArgs.Cancel = true;
@@ -1304,7 +1330,7 @@ namespace Brivelin.CyCore
 				// Plug-ins and other listeners get a last chance to veto; their cancel is passed
 				// back to the form event.
 				ViewCancelEventArgs e = new ViewCancelEventArgs(view);
-				docManager.Fire_OnViewClosing(e);
+				docManager.OnViewClosing(e);
 
 				if (e.Cancel)
 				{
@@ -1326,14 +1352,14 @@ namespace Brivelin.CyCore
 				// The view is removed before VisibleViewCount is read, so a count of zero means
 				// this was the document's last view.
 				view.Document.RemoveView(view);
-				docManager.Fire_OnViewClosed(new ViewEventArgs(view));
+				docManager.OnViewClosed(new ViewEventArgs(view));
 
 				if (view.Document.VisibleViewCount == 0)
 				{
 					// The cached active document is cleared so ActiveDocument falls back to the
 					// active view instead of returning a closed document.
 					_activeDoc = null;
-					docManager.Fire_OnCloseDocument(view.Document);
+					docManager.OnDocumentClosed(view.Document);
 				}
 			}
 		}
@@ -1346,7 +1372,7 @@ namespace Brivelin.CyCore
 			foreach (Document document in _docList)
 			{
 				// The first cancel stops the loop, so documents after it are not asked.
-				if (DocumentManager.TestCloseDocument(MDIWindow, document)
+				if (DocumentManager.ShowSaveChanges(MDIWindow, document)
 					== DialogResult.Cancel)
 				{
 					eventArgs.Cancel = true;

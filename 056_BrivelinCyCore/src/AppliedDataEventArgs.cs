@@ -1,8 +1,8 @@
 using System.Collections;
 
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	/// <summary>
 	/// Event arguments for <see cref="CyDialog.AppliedData"/> events.

@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
     #region BaseObjectFlags enum
 

@@ -1,9 +1,9 @@
 using System;
 
-using Brivelin.CyCore.Licensing;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore.Licensing;
+using Torvolio.PrilaZo;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	public sealed class C1Version
 	{

@@ -1,9 +1,9 @@
 using System;
 
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Tools;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	/// <summary>
 	/// Event that is fired when the current tool requests a new cursor.
@@ -19,7 +19,7 @@ namespace Brivelin.CyCore
 		/// <summary>
 		/// The cursor is left unset so that handlers decide it.
 		/// </summary>
-		public CursorRequestEventArgs(Brivelin.CyCore.Tools.Tool tool)
+		public CursorRequestEventArgs(Torvolio.CyCore.Tools.Tool tool)
 		{
 			m_Tool = tool;
 			m_Cursor = null;

@@ -1,8 +1,8 @@
 using System;
 
-using Brivelin.CyGUI;
+using Torvolio.CyGUI;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	/// <summary>
 	/// Describes a user-defined menu task: its caption, click handler and keyboard shortcut. These

@@ -1,11 +1,11 @@
 using System;
 using System.Runtime.Serialization;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Configuration;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	#region DocumentData
 
@@ -393,14 +393,14 @@ namespace Brivelin.CyCore
 			// Event on property changed is raised everytime -> ignore
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.Ignored;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			// sanity check
 			DocumentData documentData = Data as DocumentData;
 			if (documentData == null)
 			{
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			// An exception between here and the reset leaves the flag set, and every later update
@@ -408,8 +408,8 @@ namespace Brivelin.CyCore
 			updatingDialogData = true;
 			UpdateDialogDataResult result;
 
-			// False copies data into the controls and reports Changed; true copies the controls
-			// back into data and reports Updated.
+			// False copies data into the controls and reports DialogUpdated; true copies the controls
+			// back into data and reports DataValidated.
 			if (updateDialogData == false)
 			{
 				// get -> write
@@ -417,7 +417,7 @@ namespace Brivelin.CyCore
 
 				this.txtLastEditUser.Text = documentData.LastEditUser;
 				this.dateTimePicker1.Value = documentData.LastEditDate;
-				result = UpdateDialogDataResult.Changed;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -426,7 +426,7 @@ namespace Brivelin.CyCore
 
 				documentData.LastEditUser = this.txtLastEditUser.Text;
 				documentData.LastEditDate = this.dateTimePicker1.Value;
-				result = UpdateDialogDataResult.Updated;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			// Update finished

@@ -3,19 +3,17 @@ using System.Runtime.Serialization;
 using System.Collections;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.UndoRedo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Graphics3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.GUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyCore.Graphics2D;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	[Serializable()]
 	public class Document : CyDialogObject, IDeserializationCallback
@@ -154,11 +152,8 @@ namespace Brivelin.CyCore
 			{
 			switch (nameCase)
 				{
-				case TypeNameCase.LowerCase:
+				case TypeNameCase.Singular:
 					return ResourceHelper.GetString("Document.LowerCase.Name");
-
-				case TypeNameCase.UpperCase:
-					return ResourceHelper.GetString("Document.UpperCase.Name");
 
 				default:
 					return ResourceHelper.GetString("Document.TypeToString");
@@ -168,8 +163,8 @@ namespace Brivelin.CyCore
 		public override IList PreparePageDialog(CyDialogPageArgs args)
 			{
 			args.PageDialog.Text = ResourceHelper.GetString("Shell.Name");
-			args.PageDialog.DataEventHandling = PageEventHandlingType.AlwaysIgnore;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.AlwaysIgnore;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
 			return base.PreparePageDialog(args);
 			}
 
@@ -204,6 +199,20 @@ namespace Brivelin.CyCore
 			get
 				{
 				return this.dataObjects.GetTypedObject(typeof(DocumentData)) as DocumentData;
+				}
+			}
+
+		/// <summary>
+		/// Called before the document is written to a new file (save as, autosave copy): stamps
+		/// its data with the user and time of this edit.
+		/// </summary>
+		public void PrepareForWriting()
+			{
+			DocumentData data = this.Data;
+			if (data != null)
+				{
+				data.LastEditUser = Environment.UserName;
+				data.LastEditDate = DateTime.Now;
 				}
 			}
 
@@ -502,6 +511,18 @@ namespace Brivelin.CyCore
 			}
 
 		#endregion SelectObjectEventHandler
+
+		#region PasteCopiedObject
+
+		public delegate void DocumentDifferentPasteEventHandler(Document sender, PasteObjectEventArgs e);
+
+		/// <summary>
+		/// Raised by <see cref="Paste"/> instead of inserting the copies when the first of them is
+		/// an <see cref="IDifferentPasteable"/> that pastes them in its own way.
+		/// </summary>
+		public static event DocumentDifferentPasteEventHandler PasteCopiedObject;
+
+		#endregion PasteCopiedObject
 
 		#region CopyObjects
 
@@ -1361,6 +1382,16 @@ namespace Brivelin.CyCore
 				// Die Zwischenablageobjekte zusaetzlich duplizieren
 				BaseObjectCollList pasteObjectCopyList = Application.CopyBuffer.Copy();
 
+				// Objects pasted in their own way go to the PasteCopiedObject handlers.
+				IDifferentPasteable differentPasteable = pasteObjectCopyList[0] as IDifferentPasteable;
+				PasteObjectEventArgs pasteArgs;
+				if (differentPasteable != null && PasteCopiedObject != null && differentPasteable.CheckChildren(pasteObjectCopyList, out pasteArgs) && pasteArgs != null)
+				{
+				pasteArgs.ActiveView = view;
+				PasteCopiedObject(this, pasteArgs);
+				return;
+				}
+
 				string undoText = ResourceHelper.GetString("CyCore.Insert.UndoText");
 				if (undoText == null)
 				{
@@ -2027,7 +2058,7 @@ namespace Brivelin.CyCore
 				BaseObject baseObject = objectsToDelete[0] as BaseObject;
 				if (baseObject != null)
 				{
-				undoText = baseObject.GetTypeName(TypeNameCase.LowerCase);
+				undoText = baseObject.GetTypeName(TypeNameCase.Singular);
 				}
 			}
 
@@ -2065,7 +2096,7 @@ namespace Brivelin.CyCore
 						BaseObject baseObject = eventArgs.ResultList2[0] as BaseObject;
 						if (baseObject != null)
 							{
-							undoText = baseObject.GetTypeName(TypeNameCase.LowerCase);
+							undoText = baseObject.GetTypeName(TypeNameCase.Singular);
 							}
 						}
 					else
@@ -2253,7 +2284,7 @@ namespace Brivelin.CyCore
 						{
 						// Members are detached before Remove, so removing the group does not take
 						// them with it.
-						baseObject.ObjectGroup = null;
+						baseObject.Group = null;
 						insertedObjects.Add(new Selection(currentObject as BaseObject, 0.0));
 						}
 					}
@@ -2406,7 +2437,7 @@ namespace Brivelin.CyCore
 			{
 			if (undoText == null || undoText.Length == 0)
 				{
-				undoText = baseObject.GetTypeName(TypeNameCase.LowerCase);
+				undoText = baseObject.GetTypeName(TypeNameCase.Singular);
 				}
 
 			bool newlyOpenedEntry = this.docUndoManager.OpenEntry(UndoManager.UndoType.Inserted, undoText);
@@ -3900,7 +3931,7 @@ namespace Brivelin.CyCore
 
 				if (createUndoEntry)
 					{
-					string undoText = theObject.GetTypeName(TypeNameCase.LowerCase);
+					string undoText = theObject.GetTypeName(TypeNameCase.Singular);
 					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.MaterialDropped, undoText, undoData);
 					bool added = this.DocUndoManager.AddElement(theObject);
 					}
@@ -4023,7 +4054,7 @@ namespace Brivelin.CyCore
 
 				if (createUndoEntry)
 					{
-					string undoText = theObject.GetTypeName(TypeNameCase.LowerCase);
+					string undoText = theObject.GetTypeName(TypeNameCase.Singular);
 					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.TextureDropped, undoText, undoData);
 					bool added = this.DocUndoManager.AddElement(theObject);
 					}
@@ -4289,7 +4320,7 @@ namespace Brivelin.CyCore
 					{
 					if (objects.Count == 1)
 					{
-					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, ((BaseObject)objects[0]).GetTypeName(TypeNameCase.LowerCase));
+					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, ((BaseObject)objects[0]).GetTypeName(TypeNameCase.Singular));
 					}
 					else
 					{

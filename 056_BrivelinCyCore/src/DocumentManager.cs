@@ -1,4 +1,4 @@
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
    #region Using directives
 
@@ -9,17 +9,15 @@ namespace Brivelin.CyCore
    using System.Windows.Forms;
    using System.Drawing;
 
-   using Brivelin.PrilaZo;
-   using Brivelin.PrilaZo.IO;
-   using Brivelin.PrilaZo.GUI;
-   using Brivelin.PrilaZo.Data;
+   using Torvolio.PrilaZo;
+   using Torvolio.PrilaZo.IO;
 
-   using Brivelin.CyMath;
-   using Brivelin.CyGUI;
-   using Brivelin.CyCore.Sections;
-   using Brivelin.CyCore.Serialization;
-   using Brivelin.CyCore.PlugIn;
-   using Brivelin.CyCore.Views;
+   using Torvolio.CyMath;
+   using Torvolio.CyGUI;
+   using Torvolio.CyCore.Sections;
+   using Torvolio.CyCore.Serialization;
+   using Torvolio.CyCore.PlugIn;
+   using Torvolio.CyCore.Views;
 
    #endregion
 
@@ -148,7 +146,7 @@ namespace Brivelin.CyCore
             if (args.Document.DocumentGuid == doc.DocumentGuid)
             {
                args.Cancel = true;
-               args.BugStack.Exceptions.Push(new Brivelin.PrilaZo.BaseUserException(Localization.Strings.DalbeNia_AlreadyOpen, ResourceHelper.GetString("CyDoc_PossibleDesasterMsg")));
+               args.BugStack.Exceptions.Push(new Torvolio.PrilaZo.BaseUserException(ResourceHelper.GetString("DalbeNia_AlreadyOpen"), ResourceHelper.GetString("CyDoc_PossibleDesasterMsg")));
             }
          }
 
@@ -458,7 +456,7 @@ namespace Brivelin.CyCore
          {
             // if the path is relative then use the
             // default path as the base
-            absFileName = IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.GetAbsolutePath(fileName);
+            absFileName = IOManager.IORegistry[CyFileType.Document].DefaultPaths.GetAbsolutePath(fileName);
          }
          else // absolute path
          {
@@ -477,7 +475,7 @@ namespace Brivelin.CyCore
 
          // go through loaders
          // try to find one that supports the given extension
-         foreach (ILoader itr in IOManager.IORegistry[CyFileType.TORVOLIODocument].Loaders)
+         foreach (ILoader itr in IOManager.IORegistry[CyFileType.Document].Loaders)
          {
             IDocumentLoader loader = itr as IDocumentLoader;
             if (loader == null)
@@ -505,7 +503,7 @@ namespace Brivelin.CyCore
          if (Application.Settings.General.UseWindowsFileDialog)
          {
             // use Windows dialog
-            IORegister reg = IOManager.IORegistry[CyFileType.TORVOLIODocument];
+            IORegister reg = IOManager.IORegistry[CyFileType.Document];
             if (mOpenFileDialog == null)
             {
                FileTypeDescription fileType = reg.LoadableFileTypes[0] as FileTypeDescription;
@@ -551,10 +549,10 @@ namespace Brivelin.CyCore
          // use own dialog
 
          // get the io register for the TORVOLIO Document type
-         IORegister reg1 = IOManager.IORegistry[CyFileType.TORVOLIODocument];
+         IORegister reg1 = IOManager.IORegistry[CyFileType.Document];
 
          // display the CyOpenFileDialog
-         CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.TORVOLIODocument, reg1.Loaders);
+         CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Document, reg1.Loaders);
          if (dlg.ShowDialog(owner) == DialogResult.OK)
          {
             // chose the loader associated with the chosen file type
@@ -611,7 +609,7 @@ namespace Brivelin.CyCore
 				// Preview info for an existing file is held only while this document is saved and
 				// is disposed straight after, so it never carries over to the next document.
 				if (File.Exists(doc.DocumentFileName))
-					this.mPreviewInfo = BrivelinFile.CreatePreviewInfo(doc.DocumentFileName, CyFileType.TORVOLIODocument);
+					this.mPreviewInfo = TorvolioFile.CreatePreviewInfo(doc.DocumentFileName, CyFileType.Document);
 
             // TrySave returns true when the user cancels, so the remaining documents are skipped
             // and true is returned as "aborted"; this is the opposite sense to SaveDocument.
@@ -637,7 +635,7 @@ namespace Brivelin.CyCore
          try
          {
             // get the io register for the TORVOLIO Document type
-            IORegister reg = IOManager.IORegistry[CyFileType.TORVOLIODocument];
+            IORegister reg = IOManager.IORegistry[CyFileType.Document];
 
             IDocumentWriter writer = reg.Writers[0] as IDocumentWriter;
 
@@ -760,7 +758,7 @@ namespace Brivelin.CyCore
 
             // The document is marked unmodified before its views close, so closing the last view
             // does not prompt to save a second time.
-            doc.SetModified(false);
+            doc.SetDirtyFlag(false);
 
             // close all views related to this document
             IView[] views = new IView[doc.Views.Count];
@@ -1185,7 +1183,7 @@ namespace Brivelin.CyCore
             {
                // Choosing No clears the modified flag so later checks do not ask again for the
                // same document.
-               doc.SetModified(false);
+               doc.SetDirtyFlag(false);
             }
          }
          return result;
@@ -1357,7 +1355,7 @@ namespace Brivelin.CyCore
          bool docWritten = false;
 
          // get the io register for the TORVOLIO Document type
-         IORegister reg = IOManager.IORegistry[CyFileType.TORVOLIODocument];
+         IORegister reg = IOManager.IORegistry[CyFileType.Document];
 
          IDocumentWriter writer = null;
 
@@ -1439,7 +1437,7 @@ namespace Brivelin.CyCore
             }
             else
             {
-               CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.TORVOLIODocument, reg.Writers, path);
+               CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Document, reg.Writers, path);
                if (dlg.ShowDialog(owner) == DialogResult.OK)
                {
                   // Display a cancel-able event!
@@ -1529,7 +1527,7 @@ namespace Brivelin.CyCore
          if (docWritten) // after save!
          {
             //after saving everything was fine
-            doc.SetModified(false);
+            doc.SetDirtyFlag(false);
 
             DocumentEventArgs args = new DocumentEventArgs(doc);
             OnDocumentWritten(args);
@@ -1559,7 +1557,7 @@ namespace Brivelin.CyCore
          if (File.Exists(path))
          {
             // give the file the default backup extension
-            backupPath = System.IO.Path.ChangeExtension(path, Brivelin.PrilaZo.Configuration.CyConfig.DefaultBackupExtension);
+            backupPath = System.IO.Path.ChangeExtension(path, Torvolio.PrilaZo.Configuration.CyConfig.DefaultBackupExtension);
             // delete, if backup file exists before
             File.Delete(backupPath);
             // copy the currently saved data into the Backup file

@@ -1,11 +1,11 @@
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
 using System;
 
-using Brivelin.CySolid;
-using Brivelin.CyMath;
+using Torvolio.CySolid;
+using Torvolio.CyMath;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	#region BoundsIntersectionType Enum
 	/// <summary>

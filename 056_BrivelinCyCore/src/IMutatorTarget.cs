@@ -1,9 +1,9 @@
 using System;
 using System.Collections.Generic;
 
-using Brivelin.CyVisu.Public;
+using Torvolio.CyVisu.Public;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
     /// <summary>
 	///  Declares an interface for objects which can be used as target for mutator objects. Objects of this type are the only ones 

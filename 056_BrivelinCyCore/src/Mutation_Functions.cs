@@ -1,15 +1,14 @@
 using System;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-
-using Brivelin.PrilaZo.Commands;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 
 
-namespace Brivelin.CyCore {
+
+namespace Torvolio.CyCore {
     /// <summary>
     /// static class for managing mutation 
     /// </summary>

@@ -2,29 +2,29 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
 using System.Drawing;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Settings;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.Serialization;
-using Brivelin.CyCore.Text;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Settings;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyCore.Text;
 
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	/// <summary>
 	/// A 2D ViewManager, responsible for the 2D representation in the view.
 	/// </summary>
 	[Serializable]
-	public class ViewMan2D : Brivelin.CyCore.ViewManGeo, Brivelin.CyCore.V2D.IV2DMan
+	public class ViewMan2D : Torvolio.CyCore.ViewManGeo, Torvolio.CyCore.V2D.IV2DMan
 	{
 		///////////////////////////
 		// embedded types
@@ -511,9 +511,9 @@ namespace Brivelin.CyCore
 								// skipped for this view map.
 								if (invalidationRectsBBox.IsEmpty)
 								{
-									if (viewMap2D.b_ != null)
+									if (viewMap2D.control_ != null)
 									{
-										viewMap2D.b_.Invalidate();
+										viewMap2D.control_.Invalidate();
 										break;
 									}
 								}
@@ -1209,7 +1209,7 @@ namespace Brivelin.CyCore
 				catch (System.SystemException exception)
 				{
 					Logging.Log(this, A.PP.L(11118),
-							exception.Message, LoggingType.ErrorMessage);
+							exception.Message, LoggingType.Error);
 				}
 				finally
 				{
@@ -1408,7 +1408,7 @@ namespace Brivelin.CyCore
 				catch (System.Exception exception)
 				{
 					Logging.Log(this, A.PP.L(11883),
-							exception.Message, LoggingType.ErrorMessage);
+							exception.Message, LoggingType.Error);
 				}
 			}
 
@@ -1467,7 +1467,7 @@ namespace Brivelin.CyCore
 				catch (System.Exception exception)
 				{
 					Logging.Log(this, A.PP.L(11916),
-							exception.Message, LoggingType.ErrorMessage);
+							exception.Message, LoggingType.Error);
 				}
 			}
 
@@ -1721,7 +1721,7 @@ namespace Brivelin.CyCore
 			{
 				if (this is ViewManTopView)
 					Logging.Log(this, A.PP.L(11173), A.PP.L(11208),
-						LoggingType.WarningMessage);
+						LoggingType.Warning);
 				return;
 			}
 
@@ -1805,7 +1805,7 @@ namespace Brivelin.CyCore
 			{
 				// Failures while building the shape are logged and the segment is left out;
 				// nothing is thrown to the caller.
-				Logging.Log(this, ex.StackTrace, LoggingType.ErrorMessage);
+				Logging.Log(this, ex.StackTrace, LoggingType.Error);
 			}
 		} // InsertLineSegmentIntern
 
@@ -1834,7 +1834,7 @@ namespace Brivelin.CyCore
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, ex.StackTrace, LoggingType.ErrorMessage);
+				Logging.Log(this, ex.StackTrace, LoggingType.Error);
 			}
 		} // InsertLineSegmentIntern
 		
@@ -1873,7 +1873,7 @@ namespace Brivelin.CyCore
 			if (point1.NearEqual(point2))
 			{
 				Logging.Log(this, A.PP.L(11173), A.PP.L(11208),
-					LoggingType.WarningMessage);
+					LoggingType.Warning);
 				return;
 			}
 
@@ -1908,7 +1908,7 @@ namespace Brivelin.CyCore
 			{
 				if (this is ViewManTopView)
 					Logging.Log(this, A.PP.L(11173), A.PP.L(11208),
-						LoggingType.WarningMessage);
+						LoggingType.Warning);
 				return;
 			}
 
@@ -1945,7 +1945,7 @@ namespace Brivelin.CyCore
 			{
 				if (this is ViewManTopView)
 					Logging.Log(this, A.PP.L(11311), A.PP.L(11208),
-						LoggingType.WarningMessage);
+						LoggingType.Warning);
 				return;
 			}
 
@@ -2241,7 +2241,7 @@ namespace Brivelin.CyCore
 				// abort on repeated points
 				if (poly2.Points.Count > 0 && CyMath.Vector2.NearEqual(poly2.Points[poly2.Points.Count - 1], pt))
 				{
-					Logging.Log(this, A.PP.L(11358), A.PP.L(11381), LoggingType.WarningMessage);
+					Logging.Log(this, A.PP.L(11358), A.PP.L(11381), LoggingType.Warning);
 					return;
 				}
 				poly2.Points.Add(pt);
@@ -2292,7 +2292,7 @@ namespace Brivelin.CyCore
 				(poly.ContourCount > 0 && poly.Contours[0].PointCount == 0))
 			{
 				Logging.Log(this, A.PP.L(11511),
-					A.PP.L(11538), LoggingType.WarningMessage);
+					A.PP.L(11538), LoggingType.Warning);
 				return;
 			}
 

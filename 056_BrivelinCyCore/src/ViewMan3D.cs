@@ -1,11 +1,11 @@
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
   using System;
   using System.Collections.Generic;
   using System.Runtime.Serialization;
 
-  using Brivelin.PrilaZo;
-  using Brivelin.CyVisu.Public;
+  using Torvolio.PrilaZo;
+  using Torvolio.CyVisu.Public;
 
   /// <summary>
   /// A 3D view manager.
@@ -16,8 +16,8 @@ namespace Brivelin.CyCore
     /// <summary>
     /// A dictionary for the <see cref="ISceneNode"/> for each <see cref="BaseObject"/>.
     /// </summary>
-    protected Brivelin.CyCore.Collections.BaseObjectISceneNodeDictionary baseObjISceneNodeDict =
-      new Brivelin.CyCore.Collections.BaseObjectISceneNodeDictionary();
+    protected Torvolio.CyCore.Collections.BaseObjectISceneNodeDictionary baseObjISceneNodeDict =
+      new Torvolio.CyCore.Collections.BaseObjectISceneNodeDictionary();
 
     /// <summary>
     /// Constructor.
@@ -85,7 +85,7 @@ namespace Brivelin.CyCore
         this.baseObjISceneNodeDict.Remove(baseObject);
         // Every attached map is cast to ViewMap3D, so this manager assumes it only ever holds 3D
         // view maps; any other map type makes the cast throw.
-        Brivelin.CyCore.Collections.IIViewMapEnumerator vmListEnumerator = this.GetEnumerator();
+        Torvolio.CyCore.Collections.IIViewMapEnumerator vmListEnumerator = this.GetEnumerator();
         while (vmListEnumerator.MoveNext())
         {
           ((ViewMap3D)vmListEnumerator.Current).RemoveVisuObject(visuObject, updateOnly);
@@ -150,7 +150,7 @@ namespace Brivelin.CyCore
     public override IViewMap CreateViewMap(IView view)
     {
       if (view == null)
-        throw new BaseArgumentNullException(Resources.VIEW_NULL);
+        throw new BaseArgumentNullException(Resources.Strings.VIEW_NULL);
       return new ViewMap3D(view, this);
     } // method CreateViewMap
 
@@ -200,7 +200,7 @@ namespace Brivelin.CyCore
     public virtual void InsertVisualizationObject(BaseObject baseObject, ISceneNode visuObject)
     {
       if (baseObject == null)
-        throw new ArgumentNullException(Resources.PARAM_BASEOBJ_NULL);
+        throw new ArgumentNullException(Resources.Strings.PARAM_BASEOBJ_NULL);
       if (visuObject == null)
         throw new ArgumentNullException("visuObject");
       // An object keeps the first node registered for it; a second insert for the same object does
@@ -211,7 +211,7 @@ namespace Brivelin.CyCore
       }
       // The node is still added to every view map, even when the dictionary already held an entry
       // for this object.
-      Brivelin.CyCore.Collections.IIViewMapEnumerator vmListEnumerator = this.GetEnumerator();
+      Torvolio.CyCore.Collections.IIViewMapEnumerator vmListEnumerator = this.GetEnumerator();
       while (vmListEnumerator.MoveNext())
       {
         ((ViewMap3D)vmListEnumerator.Current).AddVisuObject(visuObject);
@@ -226,7 +226,7 @@ namespace Brivelin.CyCore
     public virtual ISceneNode GetCursoringObject(BaseObject baseObject)
     {
       if (baseObject == null)
-        throw new BaseArgumentNullException(Resources.PARAM_BASEOBJ_NULL);
+        throw new BaseArgumentNullException(Resources.Strings.PARAM_BASEOBJ_NULL);
       // The scene node is cloned, so callers can move or restyle the cursoring copy without
       // touching the node shown in the views.
       ISceneNode visualObject = this.baseObjISceneNodeDict[baseObject];

@@ -1,4 +1,4 @@
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
   using System;
   using System.Collections.Generic;
@@ -83,6 +83,36 @@ namespace Brivelin.CyCore
       } // if
     } // method ReInsertAllObjects
 
+    /// <summary>
+    /// Set while the view manager is frozen (its view is hidden).
+    /// </summary>
+    [NonSerialized]
+    private bool frozen;
+
+    /// <summary>
+    /// Stops the updates of the views while the view is hidden; the changes meanwhile are
+    /// collected.
+    /// </summary>
+    public virtual void Freeze()
+    {
+      if (!this.frozen && this.Disable(true))
+      {
+        this.frozen = true;
+      }
+    }
+
+    /// <summary>
+    /// Lets a frozen view manager update its views again, with the changes collected meanwhile.
+    /// </summary>
+    public virtual void UnFreeze()
+    {
+      if (this.frozen)
+      {
+        this.frozen = false;
+        this.Enable(true);
+      }
+    }
+
     #region IViewManGeo Members
 
     /// <summary>
@@ -111,7 +141,7 @@ namespace Brivelin.CyCore
       // Drag points exist only for selected objects, so unselected objects are skipped.
       if (baseObject.IsSelected)
       {
-        Brivelin.CyCore.Collections.IIViewMapEnumerator vmListEnumerator =
+        Torvolio.CyCore.Collections.IIViewMapEnumerator vmListEnumerator =
           this.GetEnumerator();
         while (vmListEnumerator.MoveNext())
         {

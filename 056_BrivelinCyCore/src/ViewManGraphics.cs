@@ -1,15 +1,15 @@
 // ViewManGraphics.cs: Definiton File Brivelin.CyCore.ViewManGraphics
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 { 
   using System;
   using System.Runtime.Serialization;
 
-  using Brivelin.CyMath;
-  using Brivelin.CyCore.V2D;
-  using Brivelin.CyCore.Collections;
-  using Brivelin.PrilaZo;
-  using Geo2D = Brivelin.CyMath.Geo2D;
-  using Geo3D = Brivelin.CyMath.Geo3D;
+  using Torvolio.CyMath;
+  using Torvolio.CyCore.V2D;
+  using Torvolio.CyCore.Collections;
+  using Torvolio.PrilaZo;
+  using Geo2D = Torvolio.CyMath.Geo2D;
+  using Geo3D = Torvolio.CyMath.Geo3D;
 
   /// <summary>
   /// This is a special ViewMan2D for a view on a graphic document. The specialty is that
@@ -184,11 +184,11 @@ namespace Brivelin.CyCore
     public virtual void InitializeFromView(IView originView)
     {
       if (originView == null)
-        throw new Brivelin.PrilaZo.BaseArgumentNullException(Resources.PARAM_VIEW_NULL);
+        throw new Torvolio.PrilaZo.BaseArgumentNullException(Resources.Strings.PARAM_VIEW_NULL);
       // A view without a map has no view manager to copy from, so it is rejected instead of being
       // skipped.
       if (originView.ViewMap == null)
-        throw new Brivelin.PrilaZo.BaseNullReferenceException(Resources.VIEWMAP_NULL);
+        throw new Torvolio.PrilaZo.BaseNullReferenceException(Resources.Strings.VIEWMAP_NULL);
       ViewMan2D s = originView.ViewMap.ViewMan as ViewMan2D;
       // A source that is not 2D gives nothing to copy, and the call returns without changing
       // anything.
@@ -224,9 +224,9 @@ namespace Brivelin.CyCore
           continue; // Cannot explore foilshell objects easily. There are BCrosses that create events.
         // Symbols are copied whole, as view-specific copies, instead of being broken into their 2D
         // primitives.
-        if (sb is Brivelin.CyCore.Graphics2D.BSymbol)
+        if (sb is Torvolio.CyCore.Graphics2D.BSymbol)
         {
-          Brivelin.CyCore.Graphics2D.BSymbol symb =
+          Torvolio.CyCore.Graphics2D.BSymbol symb =
             new Graphics2D.BSymbol(sb as Graphics2D.BSymbol);
           symb.IsViewSpecific = true;
           // Every copy goes into the first view map of this manager, so at least one map must be
@@ -236,8 +236,8 @@ namespace Brivelin.CyCore
         else
         {
           V2DObjectList v2dObjs = kvPair.Value;
-          Brivelin.CyCore.Collections.BaseObjectCollList newObjectList =
-            new Brivelin.CyCore.Collections.BaseObjectCollList();
+          Torvolio.CyCore.Collections.BaseObjectCollList newObjectList =
+            new Torvolio.CyCore.Collections.BaseObjectCollList();
           IV2DObjectEnumerator v2enum = v2dObjs.GetEnumerator();
           while (v2enum.MoveNext())
           {
@@ -311,7 +311,7 @@ namespace Brivelin.CyCore
                   // Several contours are collected into one polygon with holes; two-point contours
                   // in it are split off as separate lines.
                   Geo3D.Poly3Ex p3x = new Geo3D.Poly3Ex();
-                  foreach (Brivelin.CyMath.Geo2D.Poly2 p2d in pol.Poly.Contours)
+                  foreach (Torvolio.CyMath.Geo2D.Poly2 p2d in pol.Poly.Contours)
                   {
                     if (p2d != null && p2d.Points != null)
                     {
@@ -344,7 +344,7 @@ namespace Brivelin.CyCore
               }
               catch (System.Exception x1)
               {
-                Logging.Log(this, "Convert to BaseObject ", x1, LoggingType.Exclamation);
+                Logging.Log(this, "Convert to BaseObject ", x1, LoggingType.Warning);
               }
             }
             #endregion
@@ -352,14 +352,14 @@ namespace Brivelin.CyCore
             else if (v2do is V2DMeshObject)
             {
               V2DMeshObject mesh = v2do as V2DMeshObject;
-              Brivelin.CyMath.Collections.Line2List lines = mesh.MeshLines;
+              Torvolio.CyMath.Collections.Line2List lines = mesh.MeshLines;
               // Up to 50 mesh lines become single line objects; a larger mesh, for example 51
               // lines, becomes one multi-line object.
               if (lines.Count <= 50)
               {
                 Graphics2D.Line2DProperties lProps = new Graphics2D.Line2DProperties(typeof(Graphics2D.BaseLine),
                    0, mesh.LineProps);
-                foreach (Brivelin.CyMath.Geo2D.Line2 l2 in lines)
+                foreach (Torvolio.CyMath.Geo2D.Line2 l2 in lines)
                 {
                   Graphics2D.BaseLine bl = new Graphics2D.BaseLine(document, true,
                     new Vector3(l2.p1), new Vector3(l2.p2), lProps);
@@ -374,8 +374,8 @@ namespace Brivelin.CyCore
               {
                 Graphics2D.Line2DProperties lProps = new Graphics2D.Line2DProperties(typeof(Graphics2D.BaseMultiLines),
                    0, mesh.LineProps);
-                Brivelin.CyMath.Collections.Line3List l3 = new Brivelin.CyMath.Collections.Line3List();
-                foreach (Brivelin.CyMath.Geo2D.Line2 l2 in lines)
+                Torvolio.CyMath.Collections.Line3List l3 = new Torvolio.CyMath.Collections.Line3List();
+                foreach (Torvolio.CyMath.Geo2D.Line2 l2 in lines)
                 {
                   Geo3D.Line3 l3l = new Geo3D.Line3(l2);
                   l3.Add(l3l);
@@ -390,14 +390,14 @@ namespace Brivelin.CyCore
             else if (v2do is V2DMultiLines)
             {
               V2DMultiLines mlines = v2do as V2DMultiLines;
-              Brivelin.CyMath.Collections.Line2List ln2L = mlines.Lines;
+              Torvolio.CyMath.Collections.Line2List ln2L = mlines.Lines;
               Graphics2D.Line2DProperties lProps = new Graphics2D.Line2DProperties(typeof(Graphics2D.BaseMultiLines),
                 0, mlines.LineProps);
-              Brivelin.CyMath.Collections.Line3List ln3L = new Brivelin.CyMath.Collections.Line3List();
+              Torvolio.CyMath.Collections.Line3List ln3L = new Torvolio.CyMath.Collections.Line3List();
 
-              foreach (Brivelin.CyMath.Geo2D.Line2 l2 in ln2L)
+              foreach (Torvolio.CyMath.Geo2D.Line2 l2 in ln2L)
               {
-                Brivelin.CyMath.Geo3D.Line3 l3 = new Brivelin.CyMath.Geo3D.Line3(l2);
+                Torvolio.CyMath.Geo3D.Line3 l3 = new Torvolio.CyMath.Geo3D.Line3(l2);
                 int h = ln3L.Add(l3);
               }
 
@@ -409,13 +409,13 @@ namespace Brivelin.CyCore
             else if (v2do is V2DImage)
             {
               V2DImage img = v2do as V2DImage;
-              Brivelin.CyMath.Geo2D.Poly2Ex pol2 = img.Poly;
+              Torvolio.CyMath.Geo2D.Poly2Ex pol2 = img.Poly;
               if (pol2 == null || pol2.Contours == null)
                 continue;
-              Brivelin.CyMath.Geo2D.Poly2 pol3 = pol2.Contours[0];
+              Torvolio.CyMath.Geo2D.Poly2 pol3 = pol2.Contours[0];
               if (pol3 == null)
                 continue;
-              Brivelin.CyMath.Collections.Vector2List pts = pol3.Points;
+              Torvolio.CyMath.Collections.Vector2List pts = pol3.Points;
               if (pts == null)
                 continue;
               // An image needs four corner points; only the first four of the first contour are
@@ -426,8 +426,8 @@ namespace Brivelin.CyCore
                 0, Graphics2D.Filled2DType.Poly);
               // Fill and line properties are copied, so the new image does not share them with the
               // source primitive.
-              imgProps.FillProps = new Brivelin.CyGUI.Drawing.FillProperties(img.FillProps);
-              imgProps.LineProps = new Brivelin.CyGUI.Drawing.LineProperties(img.LineProps);
+              imgProps.FillProps = new Torvolio.CyGUI.Drawing.FillProperties(img.FillProps);
+              imgProps.LineProps = new Torvolio.CyGUI.Drawing.LineProperties(img.LineProps);
               newSymb = new Graphics2D.BaseImage(document, true,
                 new Vector3(pts[0]),
                 new Vector3(pts[1]),
@@ -442,7 +442,7 @@ namespace Brivelin.CyCore
               V2DText txt2 = v2do as V2DText;
               // Text is rebuilt from its owning BText to keep its text properties; text without
               // such an owner is dropped.
-              Brivelin.CyCore.Text.BText bTxt = txt2.Owner as Text.BText;
+              Torvolio.CyCore.Text.BText bTxt = txt2.Owner as Text.BText;
               if (bTxt == null)
                 continue;
               Vector3 pos = new Vector3(txt2.Position);
@@ -473,7 +473,7 @@ namespace Brivelin.CyCore
     /// Initializes from geometric object list.
     /// </summary>
     /// <param name="list">The list.</param>
-    private void InitializeFromGeo(Brivelin.CyMath.Collections.Poly2List list)
+    private void InitializeFromGeo(Torvolio.CyMath.Collections.Poly2List list)
     {
       if (list == null)
         return;
@@ -484,12 +484,12 @@ namespace Brivelin.CyCore
       // same line properties.
       Graphics2D.Filled2DProperties fProps = new Graphics2D.Filled2DProperties(typeof(Graphics2D.BasePoly),
         0, Graphics2D.Filled2DType.Poly,
-        new Brivelin.CyGUI.Drawing.LineProperties(Brivelin.CyGUI.Drawing.LineStyle.Continuous,
+        new Torvolio.CyGUI.Drawing.LineProperties(Torvolio.CyGUI.Drawing.LineStyle.Solid,
         0.0f, System.Drawing.Color.Black),
-        new Brivelin.CyGUI.Drawing.FillProperties(Brivelin.CyGUI.Drawing.FillProperties.Empty));
+        new Torvolio.CyGUI.Drawing.FillProperties(Torvolio.CyGUI.Drawing.FillProperties.Empty));
       Graphics2D.Line2DProperties lProps = new Graphics2D.Line2DProperties(typeof(Graphics2D.BaseLine),
         0, fProps.LineProps);
-      foreach (Brivelin.CyMath.Geo2D.Poly2 p2 in list)
+      foreach (Torvolio.CyMath.Geo2D.Poly2 p2 in list)
       {
         BaseObject newSymb = null;
         // Entries with fewer than two points produce no object.

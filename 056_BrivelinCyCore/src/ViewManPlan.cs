@@ -1,12 +1,12 @@
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
   using System;
   using System.Runtime.Serialization;
 
-  using Brivelin.PrilaZo;
-  using Brivelin.CyMath;
-  using Brivelin.CyCore.Collections;
-  using Brivelin.CyGUI.Drawing;
+  using Torvolio.PrilaZo;
+  using Torvolio.CyMath;
+  using Torvolio.CyCore.Collections;
+  using Torvolio.CyGUI.Drawing;
 
 
   /// <summary>
@@ -204,7 +204,7 @@ namespace Brivelin.CyCore
     public override IViewMap CreateViewMap(IView view)
     {
       if (view == null)
-        throw new BaseArgumentNullException(Resources.VIEW_NULL);
+        throw new BaseArgumentNullException(Resources.Strings.VIEW_NULL);
       IViewMap retMap = null;
       // A custom creator is used if set; otherwise a plain ViewMap2D is created.
       if (viewMapCreator != null)

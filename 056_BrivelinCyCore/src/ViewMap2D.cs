@@ -7,31 +7,30 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Printing;
 using System.Windows.Forms;
-using Brivelin.PrilaZo.IO;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Win32;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyVisu.Public.NonVisualChunks;
-using Brivelin.CyVisu.Public.Brushes;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyCore.Graphics2D.Points;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Printing;
-using Brivelin.CyCore.Dragging;
-using Brivelin.CyCore.Serialization;
-using Brivelin.CyCore.Settings;
+using Torvolio.PrilaZo.IO;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Win32;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.Public.NonVisualChunks;
+using Torvolio.CyVisu.Public.Brushes;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Printing;
+using Torvolio.CyCore.Dragging;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyCore.Settings;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
 	/// <summary>
 	/// Defines the viewmap of a two dimensional (TORVOLIO) view.
@@ -190,7 +189,7 @@ namespace Brivelin.CyCore
 					|| (Util.Abs(this.scaleX*zoomFactor) > maxScaleValue || Util.Abs(this.scaleY*zoomFactor) > maxScaleValue))
 				{
 					// for acoustic feedback
-					bool beepResult = Brivelin.PrilaZo.Win32.User32Api.MessageBeep(48);
+					bool beepResult = Torvolio.PrilaZo.Win32.User32Api.MessageBeep(48);
 					return false;
 				}
 
@@ -1086,7 +1085,7 @@ namespace Brivelin.CyCore
 				}
 				catch(Exception ex)
 				{
-					CyUtil.Logging.Log(this, ex.Message + ex.StackTrace);
+					Torvolio.PrilaZo.Logging.Log(this, ex.Message + ex.StackTrace);
 				}
 				finally
 				{
@@ -1360,7 +1359,7 @@ namespace Brivelin.CyCore
 			}
 			catch(Exception ex)
 			{
-				CyUtil.Logging.Log(null, ex.StackTrace, LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Error);
 			}
 			finally
 			{
@@ -1506,28 +1505,16 @@ namespace Brivelin.CyCore
 								if(snapLineWork == snapLine)
 									continue;
 
-								switch(snapLine.IntersectLine(snapLineWork, sp))
+								switch(snapLine.IntersectLine(snapLineWork, Util.Epsilon, sp))
 								{
 									// For finite segments, only a crossing inside both segments is
 									// kept. Crossings on an extension are accepted only when the
 									// extended line is infinite.
-									case Line2.IntersectLineResult.Coincident:
+									case Line2.IntersectLineResult.Failed:
 										continue;
-									case Line2.IntersectLineResult.LinesParallel:
-										if(!(s.SnapObject is V2DLine && s.SnapObject.Infinite
-											&& t.SnapObject is V2DLine && t.SnapObject.Infinite))
-										{
-											continue;
-										}
-										break;
-									case Line2.IntersectLineResult.LinesWork1AndWork2Intersect:
-										if(!(t.SnapObject is V2DLine && t.SnapObject.Infinite))
-										{
-											continue;
-										}
-										break;
-									case Line2.IntersectLineResult.LinesLine1AndLine2Intersect:
-										if(!(s.SnapObject is V2DLine && s.SnapObject.Infinite))
+									case Line2.IntersectLineResult.LinesIntersect:
+										if(!((s.SnapObject is V2DLine && s.SnapObject.Infinite) || snapLine.OnLineSegment(sp))
+											|| !((t.SnapObject is V2DLine && t.SnapObject.Infinite) || snapLineWork.OnLineSegment(sp)))
 										{
 											continue;
 										}
@@ -2500,14 +2487,14 @@ namespace Brivelin.CyCore
 		}
 		public override void StartInsertionTool(string fileName, CyFileType fileType, int keyState)
 		{
-			if(fileType == CyFileType.Symbol_2D)
+			if(fileType == CyFileType.Symbol)
 			{
 				BSymbol newSymbol = null;
 				try
 				{
 					V2DObjectList v2DObjList = null;
 					IGraphics2DLoader graphics2DLoader =
-						IOManager.IORegistry[CyFileType.Symbol_2D].FindLoaderByExtension(fileName) as
+						IOManager.IORegistry[CyFileType.Symbol].FindLoaderByExtension(fileName) as
 							IGraphics2DLoader;
 					if(graphics2DLoader != null)
 					{
@@ -2701,7 +2688,7 @@ namespace Brivelin.CyCore
 			float unscaledWidth = (float)lineProps.Width;
 
 			Pen pen = null;
-			if(lineProps.LineStyle == LineStyle.Standard)
+			if(lineProps.LineStyle == LineStyle.Solid)
 			{
 				pen = new Pen(lineProps.LineColor);
 				if(pen != null)
@@ -2787,7 +2774,7 @@ namespace Brivelin.CyCore
 			if(Application.IsPrinting)
 				return lineProps.CreatePen(graphics);
 			else if(!Application.Settings.Common.ShowLineWidth)
-				return lineProps.CreateHairlinePen();
+				return lineProps.CreateHairlinePen(lineProps.LineColor);
 			return this.CreateZoomScaledPen(lineProps, graphics);
 		}
 		public Pen CreateScaledPen(LineProperties lineProps, Graphics graphics,
@@ -2804,7 +2791,7 @@ namespace Brivelin.CyCore
 					return this.CreateScaledPen(graphics, lineProps, v2l.Line.Length);
 				}
 			}
-			else if(lineProps.LineStyle == LineStyle.Standard)
+			else if(lineProps.LineStyle == LineStyle.Solid)
 			{
 				// This assumes that a standard-style object is a V2DLine. For other types, v2l is
 				// null.
@@ -3220,6 +3207,18 @@ namespace Brivelin.CyCore
 		{
 			return this.ToWorldC(viewManCPoint);
 		}
+		public Vector2 WCtoViewManG(Vector3 wcPoint)
+		{
+			return this.ToViewManC(wcPoint);
+		}
+		public Vector3 ViewManGtoWCG(Vector2 viewManCPoint)
+		{
+			return this.ToWorldC(viewManCPoint);
+		}
+		// Short forms the cursors, tools and view managers call.
+		public Vector2 L(Vector3 wcPoint) { return this.ToViewManC(wcPoint); }
+		public Vector2 hm(Vector3 wcPoint) { return this.ToViewManC(wcPoint); }
+		public Vector3 F(Vector2 viewManCPoint) { return this.ToWorldC(viewManCPoint); }
 		internal virtual Vector2 ToViewManC(Vector3 wcPoint)
 		{
 			Vector3 ocPoint = ((ViewMan2D)viewMan).WCtoViewManC(wcPoint);
@@ -3322,7 +3321,7 @@ namespace Brivelin.CyCore
 				string meshFileName = meshObject.Filename;
 				string meshFilePath;
 				if(PathListItem.IsRelativePath(meshFileName))
-					meshFilePath = IOManager.IORegistry[CyFileType.Mesh_3D].DefaultPaths.GetAbsolutePath(meshFileName);
+					meshFilePath = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetAbsolutePath(meshFileName);
 				else
 					meshFilePath = meshFileName;
 				if(string.IsNullOrEmpty(meshFilePath) || !File.Exists(meshFilePath))
@@ -3354,7 +3353,7 @@ namespace Brivelin.CyCore
 				Vector3 shearing = new Vector3();
 				Vector3 rotation = new Vector3();
 				Vector3 translation = new Vector3();
-				bool decomposed = Matrix4.Decompose(symbolTransform.Matrix, scaling, shearing, rotation, translation);
+				Matrix4.Decompose(symbolTransform.Matrix, scaling, translation, rotation, shearing);
 				// Only scale and z-rotation are kept from the symbol. Shearing and other rotations
 				// are dropped, and the relative offset replaces the translation.
 				Matrix4 symbolMatrix = Matrix4.Scaling(scaling.x, scaling.y, scaling.z);
@@ -3370,7 +3369,7 @@ namespace Brivelin.CyCore
 				{
 					if(fileChunkSource == null)
 						continue;
-					if(fileChunkSource.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_SYMBOL)
+					if(fileChunkSource.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_SYMBOL)
 					{
 						symbolContained = true;
 						break;
@@ -3392,7 +3391,7 @@ namespace Brivelin.CyCore
 						FileChunk fileChunkSource = sceneNode.NonVisualChunks[i];
 						if(fileChunkSource == null)
 							continue;
-						if(fileChunkSource.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_SYMBOL)
+						if(fileChunkSource.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_SYMBOL)
 						{
 							sceneNode.NonVisualChunks.RemoveAt(i);
 						}

@@ -4,30 +4,26 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyCore.Dragging;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Printing;
-using Brivelin.CyCore.Specials;
-using Brivelin.CyCore.Common;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Properties;
-using Brivelin.CyCore.Growths;
-using Brivelin.CyCore.Drawing;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyVisu.Collections;
-using Brivelin.CyVisu.Text;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.Dragging;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Printing;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Text;
+using HiddenLine = Torvolio.CyMath.HiddenLine;
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
     public class ViewMap3D : ViewMapGeo
     {
@@ -89,7 +85,7 @@ namespace Brivelin.CyCore
 			BNorthArrow nArrow = BNorthArrow.FindNorthArrow(view.Document);
 			// The handler is removed in OnClosed with a new delegate for the same method and
 			// instance.
-			if (nArrow != null) nArrow.DelegateAddToEvent(new BaseObject.BaseObjectEventHandler(OnNorthArrowAddToEvent));
+			if (nArrow != null) nArrow.DelegateAddToEvent(new BaseObjectEventHandler(OnNorthArrowAddToEvent));
         }
 
         // VIEW-PORT MANAGEMENTS
@@ -242,7 +238,7 @@ namespace Brivelin.CyCore
 			world = null;
 
 			BNorthArrow nArrow = BNorthArrow.FindNorthArrow(view.Document);
-			if (nArrow != null) nArrow.DelegateRemoveFromEvent(new BaseObject.BaseObjectEventHandler(OnNorthArrowAddToEvent));
+			if (nArrow != null) nArrow.DelegateRemoveFromEvent(new BaseObjectEventHandler(OnNorthArrowAddToEvent));
 			// Clears the mode flags so later input and paint checks do not stay blocked after
 			// closing.
 			walkthrough = false;
@@ -356,7 +352,7 @@ namespace Brivelin.CyCore
                                     // The tool is pushed only when the before-transform handler
                                     // returns false. The method returns in either case, so a
                                     // refused move does not fall through to orbiting.
-                                    if (!View.Document.BeforeTransformObjectRelatedUserAction(tArgs))
+                                    if (!View.Document.FireCallTransformToolEvent(tArgs))
                                     {
                                         Tool mouseDragTool = null;
                                         // A single movable object may supply its own move tool.
@@ -453,7 +449,7 @@ namespace Brivelin.CyCore
                     lastPickedObject = null;
                     worldView.HilitedSnapPoint = GetDragPointPosition(activeDraggedPointInfo);
                 }
-                else if (worldView.SnapCursor(e.X + 0.5, e.Y + 0.5, world, camera, null, SnapFlags.All, (double)Application.Settings.Snap.SnapRadius, ref snapResult))
+                else if (worldView.SnapCursor(e.X + 0.5, e.Y + 0.5, world, camera, (ISceneNode)null, SnapFlags.SnapOnAll, (double)Application.Settings.Snap.SnapRadius, out snapResult))
                 {
                     lastPickedObject = snapResult.NodeHit;
                     lastPickedPosition = snapResult.PointHit;
@@ -1261,7 +1257,7 @@ namespace Brivelin.CyCore
 			Vector2 pointDC = worldView.WCtoDC(point);
 
 			SnapResult snapResult = default(SnapResult);
-			if (worldView.SnapCursor(pointDC.x, pointDC.y, world, camera, snapInfo.IgnoreObjects, SnapFlags.All, (double)Application.Settings.Snap.SnapRadius, ref snapResult))
+			if (worldView.SnapCursor(pointDC.x, pointDC.y, world, camera, snapInfo.IgnoreObjects, SnapFlags.SnapOnAll, (double)Application.Settings.Snap.SnapRadius, out snapResult))
 			{
 				// The distance is measured in world units from the given point to the hit point.
 				SnapData rec = new SnapData(snapResult.PointHit.GetDistanceTo(point), pointDC, SnapData.SnapType.Point);
@@ -1270,7 +1266,7 @@ namespace Brivelin.CyCore
 
 				// A hit only in a plane is recorded as a line snap. A hit in a plane and on a line
 				// is recorded as an intersection. Any other flag stays a point snap.
-				if (snapResult.SnappedOn == SnapFlags.PointInPlane)
+				if (snapResult.SnappedOn == SnapFlags.SnapOnFaces)
 				{
 					rec.SnapLineWC = snapResult.LineHit;
 					rec.SnapLine = new Line2(worldView.WCtoDC(snapResult.LineHit.p1),
@@ -1278,7 +1274,7 @@ namespace Brivelin.CyCore
 
 					rec.Type = SnapData.SnapType.Line;
 				}
-				else if (snapResult.SnappedOn == (SnapFlags.PointInPlane|SnapFlags.PointOnLine))
+				else if (snapResult.SnappedOn == (SnapFlags.SnapOnFaces|SnapFlags.SnapOnLines))
 				{
 					rec.SnapLineWC = snapResult.LineHit;
 					rec.SnapLine = new Line2(worldView.WCtoDC(snapResult.LineHit.p1),
@@ -1341,7 +1337,7 @@ namespace Brivelin.CyCore
 			Vector3 hitPosition = new Vector3();
 
 			// note +0.5 conversion, because of ambiguity
-			if (worldView.PickObject(point.X + 0.5, point.Y + 0.5, world, camera, ref hitNode, hitPosition, SnapFlags.All, (double)Application.Settings.Selection.SelectionRadius) && hitNode != null)
+			if (worldView.PickObject(point.X + 0.5, point.Y + 0.5, world, camera, ref hitNode, hitPosition, SnapFlags.SnapOnAll, (double)Application.Settings.Selection.SelectionRadius) && hitNode != null)
 			{
 				texTrans = hitNode.TextureTransform;
 				return hitNode.Material;
@@ -1597,7 +1593,7 @@ namespace Brivelin.CyCore
                         // The view's VisuProps store System.Drawing.Color, so the Color4 value is
                         // converted before storing.
                         System.Drawing.Color colorValue = new System.Drawing.Color();
-                        value.CopyValuesTo(ref colorValue);
+                        value.CopyValuesTo(out colorValue);
                         view3D.VisuProps.BackgroundColor = colorValue;
                     }
                     viewForm.Invalidate();
@@ -1649,7 +1645,7 @@ namespace Brivelin.CyCore
                     if (view3D != null)
                     {
                         System.Drawing.Color colorValue = new System.Drawing.Color();
-                        value.CopyValuesTo(ref colorValue);
+                        value.CopyValuesTo(out colorValue);
                         view3D.VisuProps.TopColor = colorValue;
                     }
                     viewForm.Invalidate();
@@ -1669,7 +1665,7 @@ namespace Brivelin.CyCore
                     if (view3D != null)
                     {
                         System.Drawing.Color colorValue = new System.Drawing.Color();
-                        value.CopyValuesTo(ref colorValue);
+                        value.CopyValuesTo(out colorValue);
                         view3D.VisuProps.HighColor = colorValue;
                     }
                     viewForm.Invalidate();
@@ -1690,7 +1686,7 @@ namespace Brivelin.CyCore
                     if (view3D != null)
                     {
                         System.Drawing.Color colorValue = new System.Drawing.Color();
-                        value.CopyValuesTo(ref colorValue);
+                        value.CopyValuesTo(out colorValue);
                         view3D.VisuProps.LowColor = colorValue;
                     }
                 }
@@ -1710,7 +1706,7 @@ namespace Brivelin.CyCore
                     if (view3D != null)
                     {
                         System.Drawing.Color colorValue = new System.Drawing.Color();
-                        value.CopyValuesTo(ref colorValue);
+                        value.CopyValuesTo(out colorValue);
                         view3D.VisuProps.BottomColor = colorValue;
                     }
                 }
@@ -1893,7 +1889,7 @@ namespace Brivelin.CyCore
                 // Picks repeatedly along the same view ray to collect every object behind the
                 // cursor, not only the nearest. Each pass restarts the ray just past the previous
                 // hit. The loop ends when nothing more is hit, or after 100 passes.
-                while(worldView.PickObject(pCursor, viewRay, igNode, world, camera, ref hitNode, hitPosition, SnapFlags.All, 5.0))
+                while(worldView.PickObject(pCursor, viewRay, igNode, world, camera, ref hitNode, hitPosition, SnapFlags.SnapOnAll, 5.0))
 				{
                     safety++;
                     // A hard cap on the number of passes. It keeps a renderer that keeps reporting
@@ -1966,7 +1962,7 @@ namespace Brivelin.CyCore
 			string fileName = fileDialog.ChosenFile;
 
 			Cursor oldCursor = viewForm.Cursor;
-			viewForm.Cursor = Cursors.WaitCursor;
+			viewForm.Cursor = System.Windows.Forms.Cursors.WaitCursor;
 
 			BMeshObject bObj = null;
 			try
@@ -1994,11 +1990,11 @@ namespace Brivelin.CyCore
 			DisplayMode dm = worldView.DisplayMode;
 			switch ((sender as MenuItem).Index)
 			{
-				case 0:	dm = DisplayMode.QuickFill;	break;
-				case 1:	dm = DisplayMode.Lines;		break;
-				case 2:	dm = DisplayMode.Filled;	break;
-				case 3:	dm = DisplayMode.Transparent; break;
-				case 4:	dm = DisplayMode.Shaded;	break;
+				case 0:	dm = DisplayMode.Flat;	break;
+				case 1:	dm = DisplayMode.Wire;		break;
+				case 2:	dm = DisplayMode.FlatTextured;	break;
+				case 3:	dm = DisplayMode.Wire; break;
+				case 4:	dm = DisplayMode.GouraudTextured;	break;
 				// The display mode is left unchanged. Unlike IsOrtho, this toggle does not reframe
 				// the view.
 				case 6:	camera.Ortho = !camera.Ortho;
@@ -2017,7 +2013,7 @@ namespace Brivelin.CyCore
 			{
 				ColorDialog dlg = new ColorDialog();
 				Color c = new Color();
-				worldView.BackgroundColor.CopyValuesTo(ref c);
+				worldView.BackgroundColor.CopyValuesTo(out c);
 				dlg.Color = c;
 				if (dlg.ShowDialog() == DialogResult.OK)
 				{
@@ -2033,14 +2029,14 @@ namespace Brivelin.CyCore
 				if (BrowseForTexture(ref newURL))
 				{
 					Cursor oldCursor = viewForm.Cursor;
-					viewForm.Cursor = Cursors.WaitCursor;
+					viewForm.Cursor = System.Windows.Forms.Cursors.WaitCursor;
 					backpicURL = newURL;
 					ITexture tex = SceneManager.LoadTexture(backpicURL, FileTypeCategoryType.Images);
 					if (tex != null)
 						worldView.BackgroundImage = tex;
 					// The mode is set even when the texture failed to load, in which case the
 					// previous background image is used.
-					worldView.BackgroundMode = BackgroundMode.Backpic;
+					worldView.BackgroundMode = BackgroundMode.ImageStretch;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}
@@ -2051,12 +2047,12 @@ namespace Brivelin.CyCore
 				if (BrowseForTexture(ref newURL))
 				{
 					Cursor oldCursor = viewForm.Cursor;
-					viewForm.Cursor = Cursors.WaitCursor;
+					viewForm.Cursor = System.Windows.Forms.Cursors.WaitCursor;
 					backpicURL = newURL;
 					ITexture tex = SceneManager.LoadTexture(backpicURL, FileTypeCategoryType.Images);
 					if (tex != null)
 						worldView.BackgroundImage = tex;
-					worldView.BackgroundMode = BackgroundMode.Skydome;
+					worldView.BackgroundMode = BackgroundMode.ImageEnvMap;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}
@@ -2067,12 +2063,12 @@ namespace Brivelin.CyCore
 				if (BrowseForTexture(ref newURL))
 				{
 					Cursor oldCursor = viewForm.Cursor;
-					viewForm.Cursor = Cursors.WaitCursor;
+					viewForm.Cursor = System.Windows.Forms.Cursors.WaitCursor;
 					backpicURL = newURL;
 					ITexture tex = SceneManager.LoadTexture(backpicURL, FileTypeCategoryType.Images);
 					if (tex != null)
 						worldView.BackgroundImage = tex;
-					worldView.BackgroundMode = BackgroundMode.Horizontal;
+					worldView.BackgroundMode = BackgroundMode.ImageCenter;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}
@@ -2083,12 +2079,12 @@ namespace Brivelin.CyCore
 				if (BrowseForTexture(ref newURL))
 				{
 					Cursor oldCursor = viewForm.Cursor;
-					viewForm.Cursor = Cursors.WaitCursor;
+					viewForm.Cursor = System.Windows.Forms.Cursors.WaitCursor;
 					backpicURL = newURL;
 					ITexture tex = SceneManager.LoadTexture(backpicURL, FileTypeCategoryType.Images);
 					if (tex != null)
 						worldView.BackgroundImage = tex;
-					worldView.BackgroundMode = BackgroundMode.Chess;
+					worldView.BackgroundMode = BackgroundMode.ImageTile;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}
@@ -2136,7 +2132,7 @@ namespace Brivelin.CyCore
 			// back off and leave the window to the raytracer.
 			raytracing = true;
 			Cursor oldCursor = viewForm.Cursor;
-			viewForm.Cursor = Cursors.WaitCursor;
+			viewForm.Cursor = System.Windows.Forms.Cursors.WaitCursor;
 
 			// A separate renderer shares the view's window handle and background settings. The
 			// view's own renderer stays untouched.
@@ -2170,7 +2166,7 @@ namespace Brivelin.CyCore
 			// prevent that two raytraces are running simultaneously
 			raytracing = true;
 			Cursor oldCursor = viewForm.Cursor;
-			viewForm.Cursor = Cursors.WaitCursor;
+			viewForm.Cursor = System.Windows.Forms.Cursors.WaitCursor;
 
 			// create raytrace renderer
 			IRendererImage raytraceRenderer = (IRendererImage)SceneManager.CreateRenderer(A.PP.L(13327));
@@ -2411,7 +2407,7 @@ namespace Brivelin.CyCore
 			return viewPoint;
         }
 
-		private void OnNorthArrowAddToEvent(BaseObjectEventArgs bArgs)
+		private void OnNorthArrowAddToEvent(object sender, BaseObjectEventArgs bArgs)
 		{
 			// Only events sent by a north arrow reapply the sun and moon settings. The view's own
 			// settings take precedence over the application defaults.

@@ -8,29 +8,29 @@ using System.Drawing.Printing;
 using Infragistics.Shared;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinToolbars;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Tools.MultiCopy;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyVisu.Files;
-using Brivelin.CyCore.Editing.AssignProperties;
-using Brivelin.CyCore.Text;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore.Dragging;
-using Brivelin.CyCore.Settings;
-using Brivelin.CyCore.Resources;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Tools.MultiCopy;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.Files;
+using Torvolio.CyCore.Editing.AssignProperties;
+using Torvolio.CyCore.Text;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore.Dragging;
+using Torvolio.CyCore.Settings;
+using Torvolio.CyCore.Resources;
 
 
-namespace Brivelin.CyCore
+namespace Torvolio.CyCore
 {
     /// <summary>
     /// Summary description for Base View.
@@ -391,7 +391,7 @@ namespace Brivelin.CyCore
             // to the view zoom and pan below.
             if (ToolStack.IsEmpty == false)
             {
-                if (ToolStack.Peek().capturesMouseWheel)
+                if (ToolStack.Peek().IsProcessingMouseWheel)
                 {
                     if ((Control.ModifierKeys & Keys.Alt) == 0)
                     {
@@ -578,7 +578,7 @@ namespace Brivelin.CyCore
 
             // The file name and type come from OnDragEnter, because the drop event itself is not
             // read. A drop without a resolved type is ignored.
-            if (string.IsNullOrEmpty(lastDragFileName) || lastDragFileType == CyFileType.None)
+            if (string.IsNullOrEmpty(lastDragFileName) || lastDragFileType == CyFileType.Unknown)
                 return;
 
             StartInsertionTool(lastDragFileName, lastDragFileType, e.KeyState);
@@ -596,7 +596,7 @@ namespace Brivelin.CyCore
             if (string.IsNullOrEmpty(fileName))
             {
                 lastDragFileName = null;
-                lastDragFileType = CyFileType.None;
+                lastDragFileType = CyFileType.Unknown;
                 return;
             }
 
@@ -716,7 +716,7 @@ namespace Brivelin.CyCore
             // The document is asked twice: once with init before the entries are built, and once
             // with createItem, which collects extra tasks appended at the end.
             CompleteContextMenuEventArgs ccme = new CompleteContextMenuEventArgs(CompleteContextMenuEventArgs.ContextMenuType.init);
-            view.Document.CompleteSelectedObjectMenu(ccme);
+            view.Document.CallCompleteContextMenu(ccme);
 
             // Separator first, then the entries for a single object or for several. A single
             // selection that is not a BaseObject returns early, so the createItem entries below
@@ -781,7 +781,7 @@ namespace Brivelin.CyCore
             }
 
             ccme = new CompleteContextMenuEventArgs(CompleteContextMenuEventArgs.ContextMenuType.createItem);
-            view.Document.CompleteSelectedObjectMenu(ccme);
+            view.Document.CallCompleteContextMenu(ccme);
 
             if (ccme.CustomTaskList.Count > 0)
             {
@@ -1012,11 +1012,11 @@ namespace Brivelin.CyCore
                 {
                     if (activeFoil == null)
                     {
-                        docman.NotifyFoilActivated(new FoilEventArgs(value));
+                        docman.OnActiveFoilChanged(new FoilEventArgs(value));
                     }
                     else if (!activeFoil.Equals(value))
                     {
-                        docman.NotifyFoilActivated(new FoilEventArgs(value));
+                        docman.OnActiveFoilChanged(new FoilEventArgs(value));
                     }
                 }
 
@@ -1097,19 +1097,19 @@ namespace Brivelin.CyCore
             {
                 Cursor cursorNew = ViewForm.Cursor;
                 if (infoList == null || infoList.Count < 1)
-                    cursorNew = Cursors.Default;
+                    cursorNew = System.Windows.Forms.Cursors.Default;
                 else
                 {
                     switch (infoList[0].DragType)
                     {
                         case DragPoint.eType.change_coordinates:
-                            cursorNew = Cursors.Hand;
+                            cursorNew = System.Windows.Forms.Cursors.Hand;
                             break;
                         case DragPoint.eType.insert:
-                            cursorNew = Cursors.SizeAll;
+                            cursorNew = System.Windows.Forms.Cursors.SizeAll;
                             break;
                         default:
-                            cursorNew = Cursors.Default;
+                            cursorNew = System.Windows.Forms.Cursors.Default;
                             break;
                     }
                 }
@@ -1331,7 +1331,7 @@ namespace Brivelin.CyCore
             if (string.IsNullOrEmpty(fileName) || !File.Exists(fileName))
                 return false;
 
-            if (IOManager.IORegistry[CyFileType.SceneNode].IsSupportedFileType(fileName) ||
+            if (IOManager.IORegistry[CyFileType.Mesh].IsSupportedFileType(fileName) ||
                 IOManager.IORegistry[CyFileType.Texture].IsSupportedFileType(fileName) ||
                 IOManager.IORegistry[CyFileType.Material].IsSupportedFileType(fileName) ||
                 IOManager.IORegistry[CyFileType.Image].IsSupportedFileType(fileName))
@@ -1406,7 +1406,7 @@ namespace Brivelin.CyCore
                     // could be a MeshData file that contains information about the object type
                     ISceneNode tmpNode = null;
 
-                    if (fileType == CyFileType.SceneNode)
+                    if (fileType == CyFileType.Mesh)
                     {
                         tmpNode = SceneManager.LoadSceneNode(fileName);
                         if (tmpNode == null)
@@ -1417,7 +1417,7 @@ namespace Brivelin.CyCore
                         // indexer must then hold an entry for it.
                         foreach (FileChunk chunk in tmpNode.NonVisualChunks)
                         {
-                            if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_INFO)
+                            if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_INFO)
                             {
                                 CygFileInfo cyInfo = CygFile.DecodeInfoChunk(chunk);
                                 if (cyInfo != null)
@@ -1441,11 +1441,11 @@ namespace Brivelin.CyCore
                             }
                         }
                     }
-                    else if (fileType == CyFileType.MeshData)
+                    else if (fileType == CyFileType.Mesh)
                     {
                         // retrieve proper ToolPlaceObject type
                         foreach (IFileTypeCategory tmpCategory in IOManager.IOCategories)
-                            if (tmpCategory.FileType == CyFileType.MeshData)
+                            if (tmpCategory.FileType == CyFileType.Mesh)
                             {
                                 if (ToolPlaceObject.SpecializedToolTypes.ContainsKey(tmpCategory))
                                 {

@@ -327,7 +327,7 @@ namespace Torvolio.CyCatalog.Addresses
         {
             // With ExcludePostalCodes the postal code is ignored and every entry passes this
             // check, including one with no code at all.
-            if (filter.PostalCodeSearchOptions == PostalCodeSearchOptions.ExcludePostalCodes)
+            if (filter.PostalCodeSearchOptions == PostalCodeSearchOption.All)
                 return true;
 
             //if you got more than 5 numbers the first five ones are shown

@@ -40,38 +40,38 @@ namespace Torvolio.ZenlaFen
         private const int MaxRecentFiles = 10;
 
         private System.ComponentModel.IContainer components;
-        internal Infragistics.Win.UltraWinStatusBar.UltraStatusBar m_statusBar;
-        private UltraWinToolbars.UltraToolbar m_menubar;
-        private UltraWinToolbars.UltraToolbar m_standard;
-        private UltraWinToolbars.UltraToolbar m_window;
-        private UltraWinToolbars.UltraToolbar m_view3d;
-        private UltraWinToolbars.UltraToolbar m_what;
-        private UltraWinToolbars.UltraToolbar m_how;
-        private UltraWinToolbars.UltraToolbar m_plugIn;
-        private UltraWinToolbars.UltraToolbar m_modification;
-        private UltraWinToolbars.UltraToolbar m_pluginMenubar;
-        private UltraWinToolbars.StateButtonTool m_SelectButton;
-        private UltraWinToolbars.PopupMenuTool m_ModificationToolsCategories;
-        private UltraWinToolbars.PopupMenuTool m_ToolMenuModifictaionCategories;
+        internal Infragistics.Win.UltraWinStatusBar.UltraStatusBar statusBar;
+        private UltraWinToolbars.UltraToolbar mainToolbar;
+        private UltraWinToolbars.UltraToolbar snapToolbar;
+        private UltraWinToolbars.UltraToolbar viewToolbar;
+        private UltraWinToolbars.UltraToolbar displayToolbar;
+        private UltraWinToolbars.UltraToolbar mainToolbar2;
+        private UltraWinToolbars.UltraToolbar secondaryToolbar;
+        private UltraWinToolbars.UltraToolbar categoryToolbar;
+        private UltraWinToolbars.UltraToolbar documentToolbar;
+        private UltraWinToolbars.UltraToolbar mainMenubar;
+        private UltraWinToolbars.StateButtonTool selectionModeButton;
+        private UltraWinToolbars.PopupMenuTool firstViewMenu;
+        private UltraWinToolbars.PopupMenuTool categoryMenu;
         private Infragistics.Win.UltraWinStatusBar.UltraStatusPanel m_statusBarPaneMessage;
         private Infragistics.Win.UltraWinStatusBar.UltraStatusPanel m_statusBarCoordX;
         private Infragistics.Win.UltraWinStatusBar.UltraStatusPanel m_statusBarCoordY;
         private Infragistics.Win.UltraWinStatusBar.UltraStatusPanel m_statusBarCoordZ;
-        private UltraWinToolbars.ComboBoxTool m_ViewpointCombobox;
+        private UltraWinToolbars.ComboBoxTool viewPointCombo;
         private System.Windows.Forms.ImageList m_documentImageList;
-        private Infragistics.Win.UltraWinTabbedMdi.UltraTabbedMdiManager m_tabbedMdiManager;
+        private Infragistics.Win.UltraWinTabbedMdi.UltraTabbedMdiManager tabbedMdiManager;
         private System.Windows.Forms.ListView m_listView;
-        private Torvolio.CyCatalog.Catalog m_catalog;
-        private Torvolio.DalbeNia.DocumentViewer m_explorerPanelViewer;
+        private Torvolio.CyCatalog.Catalog catalog;
+        private Torvolio.DalbeNia.DocumentViewer documentViewer;
         private System.Windows.Forms.ImageList m_imageList;
-        private System.Windows.Forms.ListBox m_listBox1;
-        private System.Windows.Forms.TextBox m_textBox1;
+        private System.Windows.Forms.ListBox undoList;
+        private System.Windows.Forms.TextBox undoStatusText;
         private Infragistics.Win.Misc.UltraGroupBox m_groupBox1;
         private Infragistics.Win.Misc.UltraGroupBox m_groupBox2;
-        private System.Windows.Forms.ListBox m_listBox2;
-        private System.Windows.Forms.TextBox m_textBox2;
+        private System.Windows.Forms.ListBox redoList;
+        private System.Windows.Forms.TextBox redoStatusText;
         private Infragistics.Win.UltraWinDock.AutoHideControl m_autoHideControl;
-        private Infragistics.Win.UltraWinDock.UltraDockManager m_dockManager;
+        private Infragistics.Win.UltraWinDock.UltraDockManager dockManager;
         private Infragistics.Win.UltraWinDock.WindowDockingArea m_windowDockingArea;
         private Infragistics.Win.UltraWinDock.DockableWindow m_dockableWindow1;
         private Infragistics.Win.UltraWinDock.DockableWindow m_dockableWindow2;
@@ -80,11 +80,38 @@ namespace Torvolio.ZenlaFen
         private Infragistics.Win.UltraWinDock.UnpinnedTabArea m_unpinnedTabAreaTop;
         private Infragistics.Win.UltraWinDock.UnpinnedTabArea m_unpinnedTabAreaBottom;
         private UltraWinToolbars.UltraToolbarsDockArea m_toolbarsDockAreaLeft;
-        private UltraWinToolbars.UltraToolbarsManager m_uMan;
+        private UltraWinToolbars.UltraToolbarsManager toolbarsManager;
         private UltraWinToolbars.UltraToolbarsDockArea m_toolbarsDockAreaRight;
         private UltraWinToolbars.UltraToolbarsDockArea m_toolbarsDockAreaTop;
         private UltraWinToolbars.UltraToolbarsDockArea m_toolbarsDockAreaBottom;
         private System.Windows.Forms.ImageList m_toolbarImageList;
+        // State of the toolbars, menus and views (read by the other pieces of this class)
+        private readonly List<Infragistics.Win.UltraWinToolbars.ToolBase> hiddenTools = new List<Infragistics.Win.UltraWinToolbars.ToolBase>();
+        private readonly ArrayList categoryToolbarTools = new ArrayList();
+        private readonly ArrayList buttonDescriptors = new ArrayList();
+        private readonly ArrayList customViews = new ArrayList();
+        private readonly Hashtable categoriesById = new Hashtable();
+        private readonly Hashtable savedFormProps = new Hashtable();
+        private readonly NamedToolsDataList toolDataByKey = new NamedToolsDataList();
+        private readonly CategoryToolMap toolCategoryMap = new CategoryToolMap();
+        private readonly MenuNodeList menuBindings = new MenuNodeList();
+        private Torvolio.CyCore.Collections.StringObjectDictionary fileMenuEntries;
+        private Torvolio.CyCore.Collections.StringObjectDictionary viewMenuEntries;
+        private Torvolio.CyCore.Collections.StringObjectDictionary settingsMenuEntries;
+        private Torvolio.CyCore.Collections.StringObjectDictionary outputMenuEntries;
+        private Torvolio.CyCore.Collections.StringObjectDictionary helpMenuEntries;
+        private System.Windows.Forms.ImageList menuImages;
+        private string lastClickedGuid = string.Empty;
+        private string previousRibbonTabKey;
+        private string droppedFilePath;
+        private bool ribbonEnabled;
+        private bool isInitializing;
+        private bool isUpdatingToolbars;
+        private bool recentMenuEnabled;
+        // Key of the main window's own ribbon group, the first entry of ribbonGroups
+        private readonly Guid dw = Guid.NewGuid();
+        // Guide family of the last guide click ("GuideLine", "GuideRange", ...), passed on to the guide how tools
+        private string _GuideLineOrRange;
 
         #region ctor and dtor
         /// <summary>
@@ -98,7 +125,7 @@ namespace Torvolio.ZenlaFen
             // thread.
             m_ShowBuildDateProblemTimer = new System.Timers.Timer();
             m_ShowBuildDateProblemTimer.Interval = 2000;
-            m_ShowBuildDateProblemTimer.Elapsed += new System.Timers.ElapsedEventHandler(TimerEventShowBuildDateProblem);
+            m_ShowBuildDateProblemTimer.Elapsed += new System.Timers.ElapsedEventHandler(CollectGarbage);
             m_ShowBuildDateProblemTimer.Start();
 
             try
@@ -134,7 +161,7 @@ namespace Torvolio.ZenlaFen
                 
                 Thread.CurrentThread.TrySetApartmentState(ApartmentState.STA);
 
-                ThreadExceptionHandler exceptionHandler = new ThreadExceptionHandler();
+                ErrorHandling.ErrorHandler exceptionHandler = new ErrorHandling.ErrorHandler();
                 // This handler receives exceptions raised on the UI thread while Application.Run
                 // pumps messages.
                 Application.ThreadException += new ThreadExceptionEventHandler(exceptionHandler.OnThreadException);
@@ -238,7 +265,7 @@ namespace Torvolio.ZenlaFen
 
                 // The pipe is created after the handle-based initialization succeeded and before
                 // the message loop starts.
-                mainWindow.CreatePipe();
+                mainWindow.StartPipeListener();
 
                 Application.Run(mainWindow);
             }
@@ -287,7 +314,8 @@ namespace Torvolio.ZenlaFen
                 }
                 text += "\n" + Torvolio.ZenlaFen.ResourceHelper.GetString("strPostMortemExceptionMessage");
 
-                ExceptionDialog dlg = new Torvolio.ZenlaFen.ExceptionDialog(caption, text);
+                Torvolio.PrilaZo.IO.MessageAndLinkDialog dlg = new Torvolio.PrilaZo.IO.MessageAndLinkDialog();
+                dlg.Initialize(caption, text, "strUpdateMenuSupportURL");
                 // The dialog is modal, so plug-in finalization in Main waits until it is closed.
                 dlg.ShowDialog();
 
@@ -295,8 +323,8 @@ namespace Torvolio.ZenlaFen
         }
 
 
-        private Torvolio.PrilaZo.IO.ManagedPipe m_pipe = null;
-        private Thread m_pThread = null;
+        private Torvolio.PrilaZo.IO.ManagedPipe viewerPipe = null;
+        private Thread pipeThread = null;
         private string m_draggedObjectBitmapFilename = null;
         private bool m_ButtonToolTipsMode = true;
         private bool m_PreFilterMessage = false;
@@ -562,8 +590,8 @@ namespace Torvolio.ZenlaFen
             InitializeComponent();
 
             m_imageList.Images.Add("imgHtmlHelp", ResourceHelper.LoadBitmap("imgHtmlHelp"));
-            ConfigureActiveDocTask();
-            ConfigureStatusBar();
+            RegisterIoHandlers();
+            CreateStatusPanels();
 
             // The saved window placement is restored under the key "MainMDIParent" and checked
             // against the virtual screen, which spans all monitors.
@@ -591,77 +619,77 @@ namespace Torvolio.ZenlaFen
 
             m_AppConfigInfos = new AppConfigInfos();
 
-            m_ribbonFileData = new List<Torvolio.CyCore.PlugIn.RibbonGroupData>();
-            m_ribbonFileData.Add(new Torvolio.CyCore.PlugIn.RibbonGroupData(dw.ToString()));
+            ribbonGroups = new List<Torvolio.CyCore.PlugIn.RibbonGroupData>();
+            ribbonGroups.Add(new Torvolio.CyCore.PlugIn.RibbonGroupData(dw.ToString()));
 
             // Toolbars are matched by key. A key that is not present leaves its field null.
-            foreach (UltraWinToolbars.UltraToolbar u in m_uMan.Toolbars)
+            foreach (UltraWinToolbars.UltraToolbar u in toolbarsManager.Toolbars)
             {
                 if (u.Key == "MainMenubar")
                 {
-                    m_menubar = u;
+                    mainToolbar = u;
                 }
                 else if (u.Key == "Standard")
                 {                    
-                    m_standard = u;
+                    snapToolbar = u;
                 }
                 else if (u.Key == "Window")
                 {
-                    m_window = u;
+                    viewToolbar = u;
                 }
                 else if (u.Key == "What")
                 {
-                    m_what = u;
-                    m_SelectButton = m_what.Tools["Select"] as UltraWinToolbars.StateButtonTool;
-                    m_ModificationToolsCategories = m_what.Tools["Tools"] as UltraWinToolbars.PopupMenuTool;
+                    mainToolbar2 = u;
+                    selectionModeButton = mainToolbar2.Tools["Select"] as UltraWinToolbars.StateButtonTool;
+                    firstViewMenu = mainToolbar2.Tools["Tools"] as UltraWinToolbars.PopupMenuTool;
 
                 }
                 else if (u.Key == "How")
                 {
-                    m_how = u;
+                    secondaryToolbar = u;
                 }
                 else if (u.Key == "View3D")
                 {
-                    m_view3d = u;
-                    foreach (UltraWinToolbars.ToolBase tool in m_view3d.Tools)
+                    displayToolbar = u;
+                    foreach (UltraWinToolbars.ToolBase tool in displayToolbar.Tools)
                     {
                         // All View3D tools start disabled. The loop stops at ViewPointCombo, so
                         // tools after it in the collection are not disabled here.
                         tool.SharedProps.Enabled = false; // enabled when there is a 3D document
                         if (tool.Key == "ViewPointCombo")
                         {
-                            m_ViewpointCombobox = (UltraWinToolbars.ComboBoxTool)tool;
-                            if(null != m_ViewpointCombobox)
+                            viewPointCombo = (UltraWinToolbars.ComboBoxTool)tool;
+                            if(null != viewPointCombo)
                             {
                                 // The viewpoint combo starts with an empty value list.
-                                m_ViewpointCombobox.ValueList = new Infragistics.Win.ValueList();
+                                viewPointCombo.ValueList = new Infragistics.Win.ValueList();
                             }
                             break;
                         }
                     }
                 }
                 else if (u.Key == "PlugIn")
-                    m_plugIn = u;
+                    categoryToolbar = u;
                 else if (u.Key == "Modification")
                 {
-                    m_modification = u;
-                    m_ToolMenuModifictaionCategories = m_modification.Tools["ModificationCategories"] as UltraWinToolbars.PopupMenuTool;
+                    documentToolbar = u;
+                    categoryMenu = documentToolbar.Tools["ModificationCategories"] as UltraWinToolbars.PopupMenuTool;
                 }
                 else if (u.Key == "PlugInMenubar")
                 {
-                    m_pluginMenubar = u;
+                    mainMenubar = u;
                 }
             }
 
             /// Hide the measuring tools of the How toolbar if the angle measurement tool is available
-            if (m_uMan.Tools.IndexOf("MeasuringAngle") >= 0)
+            if (toolbarsManager.Tools.IndexOf("MeasuringAngle") >= 0)
             {
                 // These four How tools are hidden only when the manager contains MeasuringAngle.
-                // m_how must have been found in the loop above.
-                m_how.Tools["MeasuringDistancePolygon"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
-                m_how.Tools["MeasuringAngle"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
-                m_how.Tools["AngleMeasurementHow1"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
-                m_how.Tools["MeasuringDistancePolygonText"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
+                // secondaryToolbar must have been found in the loop above.
+                secondaryToolbar.Tools["MeasuringDistancePolygon"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
+                secondaryToolbar.Tools["MeasuringAngle"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
+                secondaryToolbar.Tools["AngleMeasurementHow1"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
+                secondaryToolbar.Tools["MeasuringDistancePolygonText"].InstanceProps.Visible = Infragistics.Win.DefaultableBoolean.False;
             }
 
             // Settings are loaded before the toolbars are initialized.
@@ -672,23 +700,34 @@ namespace Torvolio.ZenlaFen
             // be overridden from the version resources.
             if (Torvolio.PrilaZo.VersionResources.TrainingVideosUrl == null)
             {
-                int index = m_uMan.Tools.IndexOf("TrainingVideos");
+                int index = toolbarsManager.Tools.IndexOf("TrainingVideos");
                 if (index >= 0)
-                    m_uMan.Tools.RemoveAt(index);
+                    toolbarsManager.Tools.RemoveAt(index);
             }
             else
             {
                 /// Read version resource overruled value
                 Torvolio.PrilaZo.VersionResources.ReadOpen();
                 // The current caption is used as the default when no overriding value exists.
-                string trainingVideosMenuTitle = Torvolio.PrilaZo.VersionResources.ReadValue<string>("strWizardMenuBarVideos", m_uMan.Tools["TrainingVideos"].SharedProps.Caption);
-                m_uMan.Tools["TrainingVideos"].SharedProps.Caption = trainingVideosMenuTitle;
+                string trainingVideosMenuTitle = Torvolio.PrilaZo.VersionResources.ReadValue<string>("strWizardMenuBarVideos", toolbarsManager.Tools["TrainingVideos"].SharedProps.Caption);
+                toolbarsManager.Tools["TrainingVideos"].SharedProps.Caption = trainingVideosMenuTitle;
 
                 Torvolio.PrilaZo.VersionResources.ReadClose();
             }
 
-            m_explorerPanelViewer.Initialize();
+            documentViewer.Initialize();
         }
+        /// <summary>
+        /// Fills the menus built at run time (the languages found beside the executable, the
+        /// plug-in manuals) and applies the version's caption, icon and ribbon menu image.
+        /// </summary>
+        private void InitializeToolbars()
+        {
+            InitializeLanguagesMenu();
+            AddPluginHelpButtons();
+            ApplyVersionResources();
+        }
+
         /// <summary>
         /// Cleanup all resources used.
         /// </summary>
@@ -713,7 +752,7 @@ namespace Torvolio.ZenlaFen
         
         string m_ribbonFileRelativePath = "RibbonFile";
 
-        private readonly List<Torvolio.CyCore.PlugIn.RibbonGroupData> m_ribbonFileData;
+        private readonly List<Torvolio.CyCore.PlugIn.RibbonGroupData> ribbonGroups;
 
         
 

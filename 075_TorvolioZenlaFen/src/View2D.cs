@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 
@@ -222,7 +221,7 @@ namespace Torvolio.ZenlaFen
 				viewMap.OnDragDrop( sender, e );
 			}
 			// To sent the focus...
-			CyUtil.Win32.User32Api.SetFocus( this.Handle );
+			Torvolio.PrilaZo.Win32.User32Api.SetFocus( this.Handle );
 		}
 
 		void OnView2DDragEnter( Object sender, DragEventArgs e )

@@ -1,7 +1,5 @@
 using Torvolio.PrilaZo;
-using Torvolio.CyCatalog.Chunks;
 using System.Windows;
-using Torvolio.CyCatalog.Win;
 
 namespace Torvolio.CyCatalog.ChunkData
 {

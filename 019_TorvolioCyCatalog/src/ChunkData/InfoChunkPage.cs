@@ -9,7 +9,6 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.ChunkEditor;
 
 using Torvolio.CyVisu.Files;
 
@@ -90,7 +89,7 @@ namespace Torvolio.CyCatalog.ChunkData
 
 		public void InitGraphics2D()
 		{
-			// Once set, export writes CygObjectType.None, whatever the single fixed entry in the
+			// Once set, export writes CygObjectType.NotSpecified, whatever the single fixed entry in the
 			// combo says.
 			initNew = true;
 
@@ -133,7 +132,7 @@ namespace Torvolio.CyCatalog.ChunkData
 				if(cboObjectType.SelectedIndex >=0 && !initNew)
 					info.ObjectType = (CygObjectType)cboObjectType.SelectedIndex;
 				else
-					info.ObjectType = CygObjectType.None;
+					info.ObjectType = CygObjectType.NotSpecified;
 
 				info.AdditionalInfo = edtAdditionalInfo.Text;
 				info.Comment = edtComment.Text;

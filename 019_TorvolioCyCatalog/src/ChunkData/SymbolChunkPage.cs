@@ -3,9 +3,7 @@ namespace Torvolio.CyCatalog.ChunkData
 	using System;
 	using System.Windows.Forms;
 
-	using Torvolio.CyCore.Enum;
 	using Torvolio.CyCore.Serialization;
-	using Torvolio.CyCore.Tabulator;
 	using Torvolio.CyCore.V2D;
 	using Torvolio.CyGUI;
 	using Torvolio.CyMath;
@@ -24,7 +22,7 @@ namespace Torvolio.CyCatalog.ChunkData
 		/// preview view.
 		/// </summary>
 		public	SymbolChunkPage()
-			: base( TorvolioChunkIDs.CYG_CHUNK_ID_SYMBOL, ResourceHelper.GetString("strChunkSymbolDescription") )
+			: base( TorvolioChunkIDs.CYG_CHUNK_ID_SYMBOL, CyCatalog.ResourceHelper.GetString("strChunkSymbolDescription") )
 		{
 			InitializeComponent();
 		}
@@ -99,8 +97,8 @@ namespace Torvolio.CyCatalog.ChunkData
 		{
 			try
 			{
-				IORegister	reg				= IOManager.IORegistry[CyFileType.Symbol];
-				var			dialog			= new CyOpenFileDialog( CyFileType.Symbol, reg.Loaders );
+				IORegister	reg				= IOManager.IORegistry[CyFileType.Graphics2D];
+				var			dialog			= new CyOpenFileDialog( CyFileType.Graphics2D, reg.Loaders );
 
 				if (dialog.ShowDialog() == DialogResult.OK)
 				{

@@ -5,7 +5,6 @@ namespace Torvolio.CyCatalog.ProducerCatalog
 	using Infragistics.Win.Misc;
 	using Infragistics.Win.UltraWinEditors;
 	
-	using Torvolio.CyCore.Core;
 	using Torvolio.CyGUI;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyGUI.Controls.CatalogTreeView;	

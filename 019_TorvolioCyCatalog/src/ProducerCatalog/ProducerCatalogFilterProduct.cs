@@ -7,7 +7,6 @@ namespace Torvolio.CyCatalog.ProducerCatalog
 	using Infragistics.Win.Misc;
 	using Infragistics.Win.UltraWinEditors;
 	
-	using Torvolio.CyCore.Core;
 	using Torvolio.CyGUI;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyGUI.Controls.CatalogTreeView;	
@@ -29,7 +28,7 @@ namespace Torvolio.CyCatalog.ProducerCatalog
 			: base ( ID, searchString )
 		{
 			this.type						= Enum;
-			this.producerList				= new Data.Producer( GlobalConfig.DatabasePath ).GetProducerAscending( filterCompanies );
+			this.producerList				= new ProducerCatalogHandler( GlobalConfig.DatabasePath ).GetProducerAscending( filterCompanies );
 		}
 
 		#endregion	

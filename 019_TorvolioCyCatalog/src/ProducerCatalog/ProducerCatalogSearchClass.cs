@@ -2,9 +2,6 @@ using Torvolio.PrilaZo;
 using Torvolio.CyCore;
 using Torvolio.CyCatalog.ChunkData;
 using System.Windows.Forms;
-using Torvolio.CyCatalog.Catalog;
-using Torvolio.CyCatalog.Producer;
-using Torvolio.CyCatalog.Dlg;
 
 namespace Torvolio.CyCatalog.ProducerCatalog
 {

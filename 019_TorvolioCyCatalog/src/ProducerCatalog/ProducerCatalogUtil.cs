@@ -6,6 +6,7 @@ using System.IO;
 using ICSharpCode.SharpZipLib.Zip;
 using Torvolio.CyGUI.Controls.CatalogTreeView;
 using Torvolio.PrilaZo;
+using PCDataFiltering = Torvolio.CyCatalog.ProducerCatalogHandler;
 
 namespace Torvolio.CyCatalog.ProducerCatalog
 {

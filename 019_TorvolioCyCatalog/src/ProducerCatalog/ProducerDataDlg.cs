@@ -8,7 +8,6 @@ namespace Torvolio.CyCatalog.ProducerCatalog
 	
 	using Infragistics.Win.Misc;
 	
-	using Torvolio.CyCatalog.Data;
 	using Torvolio.CyGUI;
 	using Torvolio.PrilaZo.IO;
 	

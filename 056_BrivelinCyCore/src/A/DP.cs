@@ -1,10 +1,10 @@
 using System;
 using System.Runtime.CompilerServices;
-using Msg = Brivelin.CyCore.ResourceHelper;
-using CyCore = Brivelin.CyCore;
-using Brivelin.CyCore.Licensing;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Win32;
+using Msg = Torvolio.CyCore.ResourceHelper;
+using CyCore = Torvolio.CyCore;
+using Torvolio.CyCore.Licensing;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Win32;
 
 namespace A
 {

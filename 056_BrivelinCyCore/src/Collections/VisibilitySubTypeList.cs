@@ -1,9 +1,9 @@
 using System;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo.Collections;
+using Torvolio.PrilaZo.Collections;
 
-namespace Brivelin.CyCore.Collections {
+namespace Torvolio.CyCore.Collections {
     // --------------------- class VisibilitySubTypeList -----------------------
     [Serializable]
     public class VisibilitySubTypeList : BaseList<VisibilitySubType> {

@@ -1,4 +1,4 @@
-namespace Brivelin.CyCore.Controls
+namespace Torvolio.CyCore.Controls
 {
     using System;
     using System.Windows.Forms;
@@ -8,7 +8,7 @@ namespace Brivelin.CyCore.Controls
 	
     using System.Diagnostics.CodeAnalysis;
 
-    using Brivelin.PrilaZo.Collections;
+    using Torvolio.PrilaZo.Collections;
 
     /// <summary>
     /// Checked list of application messages keyed by message name, each entry showing and editing

@@ -1,12 +1,12 @@
 using System.Text;
 
-using Brivelin.CyGUI.Controls;
+using Torvolio.CyGUI.Controls;
 
 
-using Brivelin.CyVisu.Port;
-using Brivelin.CyVisu.Public;
+using Torvolio.CyVisu.Port;
+using Torvolio.CyVisu.Public;
 
-namespace Brivelin.CyCore.Controls
+namespace Torvolio.CyCore.Controls
 {
 	/// <summary>
 	/// Items are built only in EndInit, so setting SelectedMode before initialization finds no
@@ -78,10 +78,10 @@ namespace Brivelin.CyCore.Controls
 			itm.Tag = DisplayMode.Wire;
 			Items.Add(itm);
 			itm = new ImageComboBoxItem(ResourceHelper.GetString("strDisplayModeHiddenLine"), ResourceHelper.LoadBitmap("imgDisplayModeHiddenLine"));
-			itm.Tag = DisplayMode.Hidden;
+			itm.Tag = DisplayMode.HiddenLine;
 			Items.Add(itm);
 			itm = new ImageComboBoxItem(ResourceHelper.GetString("strDisplayModeInklined"), ResourceHelper.LoadBitmap("imgDisplayModeInklined"));
-			itm.Tag = DisplayMode.Inclined;
+			itm.Tag = DisplayMode.Inklined;
 			Items.Add(itm);
 			itm = new ImageComboBoxItem(ResourceHelper.GetString("strDisplayModeFullFeatured"), ResourceHelper.LoadBitmap("imgDisplayModeFullFeatured"));
             itm.Tag = DisplayMode.FullFeatured;

@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CyCore.Controls
+namespace Torvolio.CyCore.Controls
 {
 	#region ObjectScopeType Enum
 	/// <summary>

@@ -4,21 +4,20 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.SnapProvider;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using WinGdi = Brivelin.PrilaZo.Win32.Gdi32Api;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using WinGdi = Torvolio.PrilaZo.Win32.Gdi32Api;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath.Geo3D;
 
 #endregion
 
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
     /// <summary>
     /// Cursor for MiniTORVOLIO.
@@ -83,7 +82,7 @@ namespace Brivelin.CyCore.Cursors
         // default cursor color
         static readonly Color4 _defaultColor = new Color4(1, 0, 0);
 
-        static readonly Image _notAllowedCursorImage = ResourceHelper.LoadBitmap("Brivelin.CyCore.Images.Cursors.NOTALLOWED.BMP");
+        static readonly Image _notAllowedCursorImage = ResourceHelper.LoadBitmap("Torvolio.CyCore.Images.Cursors.NOTALLOWED.BMP");
 
         protected virtual void Dispose(bool disposing)
         {
@@ -129,7 +128,7 @@ namespace Brivelin.CyCore.Cursors
         /// Draws the 2D view-manipulation lines at the cursor position. It does nothing in non-2D
         /// views or when the list is empty.
         /// </summary>
-        protected virtual void DrawViewManLines2D(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Brivelin.CyMath.Vector3 point, Line2List viewManLines)
+        protected virtual void DrawViewManLines2D(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Torvolio.CyMath.Vector3 point, Line2List viewManLines)
         {
             ViewMap2D viewMap2D = viewMap as ViewMap2D;
             if (viewMap2D == null)
@@ -144,7 +143,7 @@ namespace Brivelin.CyCore.Cursors
             ILine2Enumerator itline = viewManLines.GetEnumerator();
             while (itline.MoveNext())
             {
-                Brivelin.CyMath.Geo2D.Line2 viewManLine = itline.Current;
+                Torvolio.CyMath.Geo2D.Line2 viewManLine = itline.Current;
                 Point manpp1 = viewMap2D.ViewManCtoDC(viewManLine.p1);
                 Point manpp2 = viewMap2D.ViewManCtoDC(viewManLine.p2);
                 
@@ -214,7 +213,7 @@ namespace Brivelin.CyCore.Cursors
                 // pixel distance between the cursor point and the origin. For example, if the
                 // origin maps to (100,200) and the point to (130,180), every line moves by
                 // (30,-20). This holds only where the mapping is a plain translation in pixels.
-                Point vmLineIncr = viewMap.WCtoDC(point) - new System.Drawing.Size(viewMap.WCtoDC(new Brivelin.CyMath.Vector3(0, 0, 0)));
+                Point vmLineIncr = viewMap.WCtoDC(point) - new System.Drawing.Size(viewMap.WCtoDC(new Torvolio.CyMath.Vector3(0, 0, 0)));
 
                 ILinePixEnumerator itLPix = viewManPixelLines.GetEnumerator();
                 while (itLPix.MoveNext())
@@ -251,7 +250,7 @@ namespace Brivelin.CyCore.Cursors
         /// Adds three axis-aligned lines of length 2 × ADD_3D that cross at point. A null color
         /// uses the default red.
         /// </summary>
-        protected void DrawCrosswire3D(Brivelin.CyMath.Vector3 point, Color4 color)
+        protected void DrawCrosswire3D(Torvolio.CyMath.Vector3 point, Color4 color)
         {
             if (visuObject == null || point == null)
                 return;
@@ -342,11 +341,11 @@ namespace Brivelin.CyCore.Cursors
             // determine box of tool's points
             BBox3 bbox = new BBox3(theTool.Points[0], point);
             Poly3 poly = new Poly3();
-            poly.Points.Add(new Brivelin.CyMath.Vector3(bbox.min.x, bbox.min.y, bbox.min.z));
-            poly.Points.Add(new Brivelin.CyMath.Vector3(bbox.max.x, bbox.min.y, bbox.min.z));
-            int id1 = poly.Points.Add(new Brivelin.CyMath.Vector3(bbox.max.x, bbox.max.y, bbox.min.z));
-            int id2 = poly.Points.Add(new Brivelin.CyMath.Vector3(bbox.min.x, bbox.max.y, bbox.min.z));
-            int id3 = poly.Points.Add(new Brivelin.CyMath.Vector3(bbox.min.x, bbox.min.y, bbox.min.z));
+            poly.Points.Add(new Torvolio.CyMath.Vector3(bbox.min.x, bbox.min.y, bbox.min.z));
+            poly.Points.Add(new Torvolio.CyMath.Vector3(bbox.max.x, bbox.min.y, bbox.min.z));
+            int id1 = poly.Points.Add(new Torvolio.CyMath.Vector3(bbox.max.x, bbox.max.y, bbox.min.z));
+            int id2 = poly.Points.Add(new Torvolio.CyMath.Vector3(bbox.min.x, bbox.max.y, bbox.min.z));
+            int id3 = poly.Points.Add(new Torvolio.CyMath.Vector3(bbox.min.x, bbox.min.y, bbox.min.z));
             DrawPolygon3D(poly, null);
         }
 
@@ -410,7 +409,7 @@ namespace Brivelin.CyCore.Cursors
         /// <summary>
         /// Draw cursor. point is in World Coordinates.
         /// </summary>
-        public virtual void Draw(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Brivelin.CyMath.Vector3 point)
+        public virtual void Draw(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Torvolio.CyMath.Vector3 point)
         {
             // various views: whole cursor, crosswire, region
             // The structure below causes the addition of the toggle point at each level!
@@ -422,7 +421,7 @@ namespace Brivelin.CyCore.Cursors
         /// <summary>
         /// Draw the snap kind.
         /// </summary>		
-        public virtual void DrawSnap(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Brivelin.CyMath.Vector3 point)
+        public virtual void DrawSnap(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Torvolio.CyMath.Vector3 point)
         {
             // Without current snap info nothing is drawn, including in the drawOldCursor mode.
             if (tool.SnapInfo == null)
@@ -462,8 +461,8 @@ namespace Brivelin.CyCore.Cursors
                                 {
                                     if (cursorSnapInfo[1].Type == SnapData.SnapType.DynamicReferenceLine)
                                     {
-                                        System.Drawing.Point pt1 = viewMap.WCtoDC(new Brivelin.CyMath.Vector3(cursorSnapInfo[1].SnapLine.p1));
-                                        System.Drawing.Point pt2 = viewMap.WCtoDC(new Brivelin.CyMath.Vector3(cursorSnapInfo[1].SnapLine.p2));
+                                        System.Drawing.Point pt1 = viewMap.WCtoDC(new Torvolio.CyMath.Vector3(cursorSnapInfo[1].SnapLine.p1));
+                                        System.Drawing.Point pt2 = viewMap.WCtoDC(new Torvolio.CyMath.Vector3(cursorSnapInfo[1].SnapLine.p2));
                                         DrawDynamicReferenceLine(graphics, pt1, pt2);
                                     }
                                 }
@@ -471,8 +470,8 @@ namespace Brivelin.CyCore.Cursors
                                 {
                                     if (cursorSnapInfo[2].Type == SnapData.SnapType.DynamicReferenceLine)
                                     {
-                                        System.Drawing.Point pt1 = viewMap.WCtoDC(new Brivelin.CyMath.Vector3(cursorSnapInfo[2].SnapLine.p1));
-                                        System.Drawing.Point pt2 = viewMap.WCtoDC(new Brivelin.CyMath.Vector3(cursorSnapInfo[2].SnapLine.p2));
+                                        System.Drawing.Point pt1 = viewMap.WCtoDC(new Torvolio.CyMath.Vector3(cursorSnapInfo[2].SnapLine.p1));
+                                        System.Drawing.Point pt2 = viewMap.WCtoDC(new Torvolio.CyMath.Vector3(cursorSnapInfo[2].SnapLine.p2));
                                         DrawDynamicReferenceLine(graphics, pt1, pt2);
                                     }
                                 }
@@ -522,7 +521,7 @@ namespace Brivelin.CyCore.Cursors
         /// </summary>
         /// <param name="viewMap"></param>
         /// <param name="point"></param>
-        public virtual void Draw3D(IViewMapGeo viewMap, Brivelin.CyMath.Vector3 point)
+        public virtual void Draw3D(IViewMapGeo viewMap, Torvolio.CyMath.Vector3 point)
         {
             if (visuObject == null)
                 return;
@@ -547,7 +546,7 @@ namespace Brivelin.CyCore.Cursors
         /// blue or red X for a point or an intersection. Any exception leaves the view without a
         /// symbol.
         /// </summary>
-        protected void DrawSnap3D(IViewMapGeo viewMap, Brivelin.CyMath.Vector3 point3D, Tool theTool)
+        protected void DrawSnap3D(IViewMapGeo viewMap, Torvolio.CyMath.Vector3 point3D, Tool theTool)
         {
             // determine the snap kind in order to draw geometry symbols accordingly
             // line = 1, point = 2, intersection = 3, plane or nothing = 0
@@ -609,8 +608,8 @@ namespace Brivelin.CyCore.Cursors
                         // 2D line selected with closest point definition
                         // or 3D line selected, but line is facing the mouse
 
-                        Brivelin.CyMath.Vector3 p1, p2, p3, p4;
-                        Brivelin.CyMath.Vector3 p11, p21, p31, p41;
+                        Torvolio.CyMath.Vector3 p1, p2, p3, p4;
+                        Torvolio.CyMath.Vector3 p11, p21, p31, p41;
                         // These are four points at the snap radius, at 0°, 45°, 90° and 135° on
                         // screen. The factor 0.71 makes the diagonals about the same length as the
                         // axes. The points mirrored through point3D below complete the eight
@@ -625,16 +624,16 @@ namespace Brivelin.CyCore.Cursors
                         p31 = point3D - (p3 - point3D);
                         p41 = point3D - (p4 - point3D);
 
-                        Brivelin.CyMath.Geo3D.Line3[] lines3 =
+                        Torvolio.CyMath.Geo3D.Line3[] lines3 =
                         {
-                            new Brivelin.CyMath.Geo3D.Line3(p1, p2),
-                            new Brivelin.CyMath.Geo3D.Line3(p2, p3),
-                            new Brivelin.CyMath.Geo3D.Line3(p3, p4),
-                            new Brivelin.CyMath.Geo3D.Line3(p4, p11),
-                            new Brivelin.CyMath.Geo3D.Line3(p11, p21),
-                            new Brivelin.CyMath.Geo3D.Line3(p21, p31),
-                            new Brivelin.CyMath.Geo3D.Line3(p31, p41),
-                            new Brivelin.CyMath.Geo3D.Line3(p41, p1)
+                            new Torvolio.CyMath.Geo3D.Line3(p1, p2),
+                            new Torvolio.CyMath.Geo3D.Line3(p2, p3),
+                            new Torvolio.CyMath.Geo3D.Line3(p3, p4),
+                            new Torvolio.CyMath.Geo3D.Line3(p4, p11),
+                            new Torvolio.CyMath.Geo3D.Line3(p11, p21),
+                            new Torvolio.CyMath.Geo3D.Line3(p21, p31),
+                            new Torvolio.CyMath.Geo3D.Line3(p31, p41),
+                            new Torvolio.CyMath.Geo3D.Line3(p41, p1)
                         };
 
                         Draw3DLines(lines3, 1.0f, false, true, System.Drawing.Color.Blue);
@@ -645,21 +644,21 @@ namespace Brivelin.CyCore.Cursors
                     {
                         // 3D point selected
 
-                        Brivelin.CyMath.Vector3 p1;
-                        Brivelin.CyMath.Vector3 p2;
+                        Torvolio.CyMath.Vector3 p1;
+                        Torvolio.CyMath.Vector3 p2;
 
                         // first the x,y diagonals
                         p1 = Tool.GetSnapRadiusDiagonalpoint(point3D, viewMapGeo, true);
                         p2 = Tool.GetSnapRadiusDiagonalpoint(point3D, viewMapGeo, false);
                         if (p1 != null && p2 != null)
                         {
-                            Brivelin.CyMath.Geo3D.Line3[] lines3 = new Brivelin.CyMath.Geo3D.Line3[2];
+                            Torvolio.CyMath.Geo3D.Line3[] lines3 = new Torvolio.CyMath.Geo3D.Line3[2];
 
-                            Brivelin.CyMath.Vector3 pout;
+                            Torvolio.CyMath.Vector3 pout;
                             pout = p1 - point3D;
-                            lines3[0] = new Brivelin.CyMath.Geo3D.Line3(point3D - pout, point3D + pout);
+                            lines3[0] = new Torvolio.CyMath.Geo3D.Line3(point3D - pout, point3D + pout);
                             pout = p2 - point3D;
-                            lines3[1] = new Brivelin.CyMath.Geo3D.Line3(point3D - pout, point3D + pout);
+                            lines3[1] = new Torvolio.CyMath.Geo3D.Line3(point3D - pout, point3D + pout);
 
                             if (kind == 2)
                                 Draw3DLines(lines3, 2.0f, false, true, System.Drawing.Color.Blue);
@@ -675,13 +674,13 @@ namespace Brivelin.CyCore.Cursors
         /// Adds the lines as children of visuObject, which must not be null. Color.Empty leaves the
         /// line's own colour. Null entries are skipped.
         /// </summary>
-        protected void Draw3DLines(Brivelin.CyMath.Geo3D.Line3[] lines, float width, bool endless, bool stayOnTop, System.Drawing.Color col)
+        protected void Draw3DLines(Torvolio.CyMath.Geo3D.Line3[] lines, float width, bool endless, bool stayOnTop, System.Drawing.Color col)
         {
             Color4 color = null;
             if (col != Color.Empty)
                 color = new Color4(col);
 
-            foreach (Brivelin.CyMath.Geo3D.Line3 line in lines)
+            foreach (Torvolio.CyMath.Geo3D.Line3 line in lines)
             {
                 if (line == null)
                     continue;
@@ -705,7 +704,7 @@ namespace Brivelin.CyCore.Cursors
         /// or y axis, at the depth of point3D. It returns null for non-3D views, for other dir
         /// values, and on any exception.
         /// </summary>
-        protected static Brivelin.CyMath.Vector3 GetSnapRadiusOrthogonalPoint(Brivelin.CyMath.Vector3 point3D,
+        protected static Torvolio.CyMath.Vector3 GetSnapRadiusOrthogonalPoint(Torvolio.CyMath.Vector3 point3D,
             ViewMapGeo viewMapGeo, char dir, double factor)
         {
             try
@@ -735,10 +734,10 @@ namespace Brivelin.CyCore.Cursors
                                 double parameter = 0.0;
 
                                 // plumb reference point to the first ray
-                                Brivelin.CyMath.Vector3 pplumbed = Brivelin.CyMath.Vector3.PlumbPoint(point3D, ray0.origin, ray0.origin + ray0.direction, ref parameter);
+                                Torvolio.CyMath.Vector3 pplumbed = Torvolio.CyMath.Vector3.PlumbPoint(point3D, ray0.origin, ray0.origin + ray0.direction, ref parameter);
 
                                 // now plumb again but with second ray
-                                pplumbed = Brivelin.CyMath.Vector3.PlumbPoint(pplumbed, ray1.origin, ray1.origin + ray1.direction, ref parameter);
+                                pplumbed = Torvolio.CyMath.Vector3.PlumbPoint(pplumbed, ray1.origin, ray1.origin + ray1.direction, ref parameter);
                                 if (pplumbed != null)
                                 {
                                     return pplumbed;
@@ -764,10 +763,10 @@ namespace Brivelin.CyCore.Cursors
                                 double parameter = 0.0;
 
                                 // plumb reference point to the first ray
-                                Brivelin.CyMath.Vector3 pplumbed = Brivelin.CyMath.Vector3.PlumbPoint(point3D, ray0.origin, ray0.origin + ray0.direction, ref parameter);
+                                Torvolio.CyMath.Vector3 pplumbed = Torvolio.CyMath.Vector3.PlumbPoint(point3D, ray0.origin, ray0.origin + ray0.direction, ref parameter);
 
                                 // now plumb again but with second ray
-                                pplumbed = Brivelin.CyMath.Vector3.PlumbPoint(pplumbed, ray1.origin, ray1.origin + ray1.direction, ref parameter);
+                                pplumbed = Torvolio.CyMath.Vector3.PlumbPoint(pplumbed, ray1.origin, ray1.origin + ray1.direction, ref parameter);
                                 if (pplumbed != null)
                                 {
                                     return pplumbed;
@@ -788,7 +787,7 @@ namespace Brivelin.CyCore.Cursors
         /// Works like GetSnapRadiusOrthogonalPoint, but the offset is diagonal: down-left when
         /// xNegativ is set, and down-right otherwise.
         /// </summary>
-        protected Brivelin.CyMath.Vector3 GetSnapRadiusDiagonalpoint(Brivelin.CyMath.Vector3 point3D,
+        protected Torvolio.CyMath.Vector3 GetSnapRadiusDiagonalpoint(Torvolio.CyMath.Vector3 point3D,
             ViewMapGeo viewMapGeo, bool xNegativ, double factor)
         {
             try
@@ -810,17 +809,17 @@ namespace Brivelin.CyCore.Cursors
                         dcPoint1 = new System.Drawing.Point(dcPoint0.X + maxAperDCFactor, dcPoint0.Y + maxAperDCFactor);
 
                     // get the ray in 3D world from that DC for x+ radius
-                    Brivelin.CyMath.Ray ray0 = viewMapGeo.GetViewRay(dcPoint0);
-                    Brivelin.CyMath.Ray ray1 = viewMapGeo.GetViewRay(dcPoint1);
+                    Torvolio.CyMath.Ray ray0 = viewMapGeo.GetViewRay(dcPoint0);
+                    Torvolio.CyMath.Ray ray1 = viewMapGeo.GetViewRay(dcPoint1);
 
                     // parameter needed for next method
                     double parameter = 0.0;
 
                     // plumb reference point to the first ray
-                    Brivelin.CyMath.Vector3 pplumbed = Brivelin.CyMath.Vector3.PlumbPoint(point3D, ray0.origin, ray0.origin + ray0.direction, ref parameter);
+                    Torvolio.CyMath.Vector3 pplumbed = Torvolio.CyMath.Vector3.PlumbPoint(point3D, ray0.origin, ray0.origin + ray0.direction, ref parameter);
 
                     // now plumb again but with second ray
-                    pplumbed = Brivelin.CyMath.Vector3.PlumbPoint(pplumbed, ray1.origin, ray1.origin + ray1.direction, ref parameter);
+                    pplumbed = Torvolio.CyMath.Vector3.PlumbPoint(pplumbed, ray1.origin, ray1.origin + ray1.direction, ref parameter);
                     if (pplumbed != null)
                     {
                         return pplumbed;
@@ -996,12 +995,12 @@ namespace Brivelin.CyCore.Cursors
         }
 
 
-        public virtual void Lines3DAddLine(Brivelin.CyMath.Geo3D.Line3 line)
+        public virtual void Lines3DAddLine(Torvolio.CyMath.Geo3D.Line3 line)
         {
             int id = lines3D.Add(line);
         }
 
-        public virtual void Lines3DAddLines(Brivelin.CyMath.Collections.Line3List lines)
+        public virtual void Lines3DAddLines(Torvolio.CyMath.Collections.Line3List lines)
         {
             lines3D.AddRange(lines);
         }
@@ -1009,7 +1008,7 @@ namespace Brivelin.CyCore.Cursors
         /// <summary>
         /// Adds every edge of the polygon as a separate Line3.
         /// </summary>
-        public virtual void Lines3DAddPoly(Brivelin.CyMath.Geo3D.Poly3 poly)
+        public virtual void Lines3DAddPoly(Torvolio.CyMath.Geo3D.Poly3 poly)
         {
             for (int i = 0; i < poly.EdgeCount; ++i)
                 lines3D.Add(poly.GetEdge(i));
@@ -1018,22 +1017,22 @@ namespace Brivelin.CyCore.Cursors
         /// <summary>
         /// Adds the edges of all contours.
         /// </summary>
-        public virtual void Lines3DAddPoly(Brivelin.CyMath.Geo3D.Poly3Ex poly)
+        public virtual void Lines3DAddPoly(Torvolio.CyMath.Geo3D.Poly3Ex poly)
         {
             IPoly3Enumerator it = poly.Contours.GetEnumerator();
             while (it.MoveNext())
             {
-                Brivelin.CyMath.Geo3D.Poly3 cpoly = it.Current;
+                Torvolio.CyMath.Geo3D.Poly3 cpoly = it.Current;
                 Lines3DAddPoly(cpoly);
             }
         }
 
-        public virtual void Lines3DAddPolys(Brivelin.CyMath.Collections.Poly3ExList polyList)
+        public virtual void Lines3DAddPolys(Torvolio.CyMath.Collections.Poly3ExList polyList)
         {
             IPoly3ExEnumerator it = polyList.GetEnumerator();
             while (it.MoveNext())
             {
-                Brivelin.CyMath.Geo3D.Poly3Ex cpoly = it.Current;
+                Torvolio.CyMath.Geo3D.Poly3Ex cpoly = it.Current;
                 Lines3DAddPoly(cpoly);
             }
         }
@@ -1042,7 +1041,7 @@ namespace Brivelin.CyCore.Cursors
         /// Rebuilds pixelLines from lines3D on every call. Every item in lines3D must be a Line3,
         /// or the cast throws.
         /// </summary>
-        public virtual void DrawLines3D(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Brivelin.CyMath.Vector3 point)
+        public virtual void DrawLines3D(System.Drawing.Graphics graphics, IViewMapGeo viewMap, Torvolio.CyMath.Vector3 point)
         {
             // convert to pixel coordinates first
             pixelLines.Clear();
@@ -1050,7 +1049,7 @@ namespace Brivelin.CyCore.Cursors
             while (it.MoveNext())
             {
                 // Lines3DAddLines and Lines3DAddPoly must only put Line3 objects into this list.
-                Brivelin.CyMath.Geo3D.Line3 cl = (Brivelin.CyMath.Geo3D.Line3)it.Current;
+                Torvolio.CyMath.Geo3D.Line3 cl = (Torvolio.CyMath.Geo3D.Line3)it.Current;
                 System.Drawing.Point pp1 = viewMap.WCtoDC(cl.p1);
                 System.Drawing.Point pp2 = viewMap.WCtoDC(cl.p2);
                 if (pp1 == pp2)   // zero lines are not drawn
@@ -1105,7 +1104,7 @@ namespace Brivelin.CyCore.Cursors
             {
                 // This is the same origin-relative shift as in DrawViewManLines2D. lines3D holds
                 // geometry relative to the origin, and point is where it is placed.
-                Point lineIncr = viewMap.WCtoDC(point) - new System.Drawing.Size(viewMap.WCtoDC(new Brivelin.CyMath.Vector3(0, 0, 0)));
+                Point lineIncr = viewMap.WCtoDC(point) - new System.Drawing.Size(viewMap.WCtoDC(new Torvolio.CyMath.Vector3(0, 0, 0)));
 
                 ILinePixEnumerator itLPix = pixelLines.GetEnumerator();
                 while (itLPix.MoveNext())
@@ -1282,7 +1281,7 @@ namespace Brivelin.CyCore.Cursors
             {
                 if (graphics == null)
                 {
-                    throw new Brivelin.PrilaZo.BaseArgumentNullException("graphics");
+                    throw new Torvolio.PrilaZo.BaseArgumentNullException("graphics");
                 }
 
                 this.graphics = graphics;
@@ -1322,7 +1321,7 @@ namespace Brivelin.CyCore.Cursors
                 BrushNull = GetStockObject(5);
                 BrushOld = SelectObject(hdc, BrushNull);
 
-                Brivelin.PrilaZo.Win32.Gdi32Api.LOGFONT lfont = new Brivelin.PrilaZo.Win32.Gdi32Api.LOGFONT();
+                Torvolio.PrilaZo.Win32.Gdi32Api.LOGFONT lfont = new Torvolio.PrilaZo.Win32.Gdi32Api.LOGFONT();
                 FontNew = WinGdi.CreateFontIndirect(ref lfont);
                 FontOld = SelectObject(hdc, FontNew);
             }
@@ -1334,11 +1333,11 @@ namespace Brivelin.CyCore.Cursors
                 return (R | (G << 8) | (B << 16));
             }
 
-            public GdiXorDrawing(Graphics graphics, Brivelin.PrilaZo.Win32.Gdi32Api.LOGFONT logFont)
+            public GdiXorDrawing(Graphics graphics, Torvolio.PrilaZo.Win32.Gdi32Api.LOGFONT logFont)
             {
                 if (graphics == null)
                 {
-                    throw new Brivelin.PrilaZo.BaseArgumentNullException("graphics");
+                    throw new Torvolio.PrilaZo.BaseArgumentNullException("graphics");
                 }
 
                 this.graphics = graphics;
@@ -1440,7 +1439,7 @@ namespace Brivelin.CyCore.Cursors
                 // The text is drawn into a path and then filled, so the glyphs use the brush
                 // selected below rather than the pen.
                 BeginPath(hdc);		// watch out the text attributes
-                IntPtr tDummyRes = WinGdi.TextOut(hdc, pos.X, pos.Y, text, text.Length);
+                bool tDummyRes = WinGdi.TextOut(hdc, pos.X, pos.Y, text, text.Length);
                 bool bDummyRes = EndPath(hdc);
                 IntPtr brushNew = CreateSolidBrush(RGB(0, 0, 0));
                 IntPtr brushOld = SelectObject(hdc, brushNew);

@@ -1,11 +1,11 @@
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
 	using System;
     using System.Drawing;
 	
-	using Brivelin.CyMath;
-	using Brivelin.CyMath.Geo2D;
-    using Brivelin.PrilaZo;
+	using Torvolio.CyMath;
+	using Torvolio.CyMath.Geo2D;
+    using Torvolio.PrilaZo;
 	
 
 	/// <summary>
@@ -39,7 +39,7 @@ namespace Brivelin.CyCore.Cursors
 			Point ptDC = viewMap.WCtoDC(point);
 
 			// NOTE : At the moment only supported in 2D viewports.
-			Brivelin.CyCore.ViewMap2D viewMap2D = viewMap as Brivelin.CyCore.ViewMap2D;
+			Torvolio.CyCore.ViewMap2D viewMap2D = viewMap as Torvolio.CyCore.ViewMap2D;
 			if(viewMap2D == null)
 				return;
 
@@ -48,7 +48,7 @@ namespace Brivelin.CyCore.Cursors
 			if(vman2D == null)
 				return;
 
-			Brivelin.CyCore.Tools.ToolAngle angle = this.tool as Brivelin.CyCore.Tools.ToolAngle;
+			Torvolio.CyCore.Tools.ToolAngle angle = this.tool as Torvolio.CyCore.Tools.ToolAngle;
 			if(angle == null)
 				return;
 
@@ -238,7 +238,7 @@ namespace Brivelin.CyCore.Cursors
 			Vector2 mid = line.p2.MidPoint(line2.p2);
 
             // Get presentational value of angle, according to unit selected.
-            Unit unit = Application.Settings.Unit.Units[UnitType.Angle];
+            Unit unit = Application.Settings.Unit.Units[(int)UnitType.Angle];
             // Without an angle unit, the raw radian value is shown with a degree sign.
             double value = (unit == null ? angle : unit.GetPresentationValue(Util.RadiansToDegrees(angle)));
 

@@ -1,25 +1,25 @@
 using System;
 using System.Drawing;
 
-using Brivelin.CyGUI.Drawing;
+using Torvolio.CyGUI.Drawing;
 
-using Geo2D = Brivelin.CyMath.Geo2D;
-using Geo3D = Brivelin.CyMath.Geo3D;
+using Geo2D = Torvolio.CyMath.Geo2D;
+using Geo3D = Torvolio.CyMath.Geo3D;
 
-using Brivelin.CyVisu.Builder;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu.Collections;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.Tools;
+using Torvolio.CyVisu.Builder;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyCore.Tools;
 
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
 	/// <summary>
 	/// Rubber-band preview for ToolArc; it draws only in 2D views and only once the tool has at
@@ -32,7 +32,7 @@ namespace Brivelin.CyCore.Cursors
     {
     }
 
-    public override void Draw ( System.Drawing.Graphics graphics , IViewMapGeo viewMap , Brivelin.CyMath.Vector3 point )
+    public override void Draw ( System.Drawing.Graphics graphics , IViewMapGeo viewMap , Torvolio.CyMath.Vector3 point )
     {
       ViewMap2D viewMap2D = viewMap as ViewMap2D;
       if ( viewMap2D == null )

@@ -3,27 +3,27 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
 
-using Brivelin.CyGUI.Drawing;
+using Torvolio.CyGUI.Drawing;
 
 using Math = System.Math;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Geo2D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Geo2D;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu.Collections;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.V2D;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.V2D;
 
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyCore.Graphics2D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.Graphics2D;
 
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
   /// <summary>
   /// Cursor that shows a ghost of one or more objects being placed: cached 2D outlines per view and
@@ -35,7 +35,7 @@ namespace Brivelin.CyCore.Cursors
     /// Scene nodes from the placed objects that carry snap points; they are excluded from snapping
     /// so the cursor does not snap to itself. Null until such a node is found.
     /// </summary>
-    protected Brivelin.CyVisu.Collections.SceneNodeList snapIgnores = null;
+    protected Torvolio.CyVisu.Collections.SceneNodeList snapIgnores = null;
     protected BaseObjectCollList baseObjects = new BaseObjectCollList();
     /// <summary>
     /// Maps each ViewMan to its computed Line2List, or to null when the objects gave no lines. It
@@ -55,7 +55,7 @@ namespace Brivelin.CyCore.Cursors
     {
       if ( baseObject == null )
       {
-        throw new BaseArgumentNullException( L.PP.L( 4267 ) ); // CursorBaseObject
+        throw new BaseArgumentNullException( A.PP.L( 4267 ) ); // CursorBaseObject
       }
       BaseObject newBaseObject = baseObject;
       // Mesh objects are cloned before rotation so the caller's object keeps its own orientation;
@@ -68,7 +68,7 @@ namespace Brivelin.CyCore.Cursors
           newBaseObject = (BaseObject) baseObject.Clone();
           if ( !Util.NearZero( bi ) )
           {
-            newBaseObject.Rotate( newBaseObject.Transformation.Matrix.Origin , CyMath.Vector3.unitZ , bi );
+            newBaseObject.Rotate( newBaseObject.Transformation.Matrix.Origin , CyMath.Vector3.unitZ , bi, false );
           }
         }
       }
@@ -84,7 +84,7 @@ namespace Brivelin.CyCore.Cursors
     {
       if ( baseObjects == null )
       {
-        throw new BaseArgumentNullException( L.PP.L( 128841 ) ); // CursorBaseObject
+        throw new BaseArgumentNullException( A.PP.L( 128841 ) ); // CursorBaseObject
       }
 
       ToolPlaceObject toolPlaceObject = tool as ToolPlaceObject;
@@ -106,7 +106,7 @@ namespace Brivelin.CyCore.Cursors
             newBaseObject = (BaseObject) baseObject.Clone();
             if ( !Util.NearZero( angle ) )
             {
-              newBaseObject.Rotate( newBaseObject.Transformation.Matrix.Origin , CyMath.Vector3.unitZ , angle );
+              newBaseObject.Rotate( newBaseObject.Transformation.Matrix.Origin , CyMath.Vector3.unitZ , angle, false );
             }
           }
         }
@@ -128,7 +128,7 @@ namespace Brivelin.CyCore.Cursors
     {
       if ( this.visuObject != null )
       {
-        Brivelin.CyVisu.Public.SceneManager.DisposeSceneNode( this.visuObject );
+        Torvolio.CyVisu.Public.SceneManager.DisposeSceneNode( this.visuObject );
       }
     }
     public override void Draw3D ( IViewMapGeo viewMap , Vector3 point )
@@ -136,7 +136,7 @@ namespace Brivelin.CyCore.Cursors
       // The group node is built once and reused; later calls only move it.
       if ( this.visuObject == null )
       {
-        IGroupNode groupNode = Brivelin.CyVisu.Public.SceneManager.CreateGroupNode();
+        IGroupNode groupNode = Torvolio.CyVisu.Public.SceneManager.CreateGroupNode();
         ViewMan3D viewMan = viewMap.ViewMan as ViewMan3D;
 
         IIBaseObjectEnumerator enumerator = baseObjects.GetEnumerator();
@@ -160,7 +160,7 @@ namespace Brivelin.CyCore.Cursors
             {
               if ( snapIgnores == null )
               {
-                snapIgnores = new Brivelin.CyVisu.Collections.SceneNodeList();
+                snapIgnores = new Torvolio.CyVisu.Collections.SceneNodeList();
               }
 
               int j = snapIgnores.Add( sceneNode );
@@ -178,7 +178,7 @@ namespace Brivelin.CyCore.Cursors
                 {
                   if ( snapIgnores == null )
                   {
-                    snapIgnores = new Brivelin.CyVisu.Collections.SceneNodeList();
+                    snapIgnores = new Torvolio.CyVisu.Collections.SceneNodeList();
                   }
                   snapIgnores.Add( tempNode );
                 }
@@ -446,7 +446,7 @@ namespace Brivelin.CyCore.Cursors
           baseObject = (BaseObject) ( enumerator.Current );
           if ( baseObject is BMeshObject )
           {
-            baseObject.Rotate( baseObject.Transformation.Matrix.Origin , CyMath.Vector3.unitZ , deltaAngle );
+            baseObject.Rotate( baseObject.Transformation.Matrix.Origin , CyMath.Vector3.unitZ , deltaAngle, false );
             isMeshObject = true;
           }
         }
@@ -553,7 +553,7 @@ namespace Brivelin.CyCore.Cursors
       }
       catch ( Exception ex )
       {
-        Logging.Log( this , L.PP.L( 128812 ) , ex , LoggingType.Error );// Roation error
+        Logging.Log( this , A.PP.L( 128812 ) , ex , LoggingType.Error );// Roation error
       }
     }
 

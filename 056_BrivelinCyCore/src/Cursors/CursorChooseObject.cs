@@ -1,14 +1,14 @@
 using System.Drawing;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyVisu.Public;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyVisu.Public;
 
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
   /// <summary>
   /// Pick cursor drawn with a 2-pixel green line; it keeps the last 3D position for the tool to
@@ -22,7 +22,7 @@ namespace Brivelin.CyCore.Cursors
     {
       if ( tool == null )
       {
-        throw new BaseArgumentNullException( L.PP.L( 123872 ) ); // CursorChooseObject
+        throw new BaseArgumentNullException( A.PP.L( 123872 ) ); // CursorChooseObject
       }
 
       this.lineWidth = 2;

@@ -1,9 +1,9 @@
 using System.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
+using Torvolio.CyMath;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
 
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
 #region class CursorDragging
 // ************************************************************************
@@ -39,7 +39,7 @@ namespace Brivelin.CyCore.Cursors
       foreach( ViewMapGeo.DragInformation di in _DragInfoList)
       {
         CyMath.Geo3D.Poly3 poly = new CyMath.Geo3D.Poly3();
-        if( di.GetPickPoly3( null, point, ref poly))
+        if( di.GetPolyFromDragInformation( null, point, ref poly))
         {
           // A closed polygon of three or more points gets its first point repeated so that the
           // closing edge is drawn too.
@@ -81,7 +81,7 @@ namespace Brivelin.CyCore.Cursors
 
       switch (di.DragType)
       {
-        case Brivelin.CyCore.Dragging.DragPoint.eType.change_coordinates:
+        case Torvolio.CyCore.Dragging.DragPoint.eType.change_coordinates:
         if( di.Points.Count > 1)
         {
           for (int i = 0; i < di.Points.Count; i++)
@@ -99,7 +99,7 @@ namespace Brivelin.CyCore.Cursors
         }
         break;
 
-        case Brivelin.CyCore.Dragging.DragPoint.eType.insert:
+        case Torvolio.CyCore.Dragging.DragPoint.eType.insert:
         if( di.Points.Count > 1)
         {
           for (int i = 0; i < di.Points.Count; i++)
@@ -151,27 +151,27 @@ namespace Brivelin.CyCore.Cursors
   /// </summary>
   CyMath.Geo3D.Poly3 TranslatePoints( ViewMapGeo.DragInformation di, CyMath.Geo3D.Poly3 poly, double z)
   {
-    CyMath.Geo3D.Poly3 retV = new Brivelin.CyMath.Geo3D.Poly3();
+    CyMath.Geo3D.Poly3 retV = new Torvolio.CyMath.Geo3D.Poly3();
 
       if( di.Points.ReferenceplaneMatrix != null)
       {
-        CyMath.Geo2D.Poly2 poly2 = new Brivelin.CyMath.Geo2D.Poly2();
-        foreach( Brivelin.CyMath.Vector3 p in poly.Points)
+        CyMath.Geo2D.Poly2 poly2 = new Torvolio.CyMath.Geo2D.Poly2();
+        foreach( Torvolio.CyMath.Vector3 p in poly.Points)
         {
           poly2.Points.Add( di.Points.ReferenceplaneMatrixInvers.MultPointUV(p));
         }
 
         if ( poly.Points.Count > 2)
-        poly2.Winding = Brivelin.CyMath.Util.WindingRule.GL_WINDING_ODD;
+        poly2.Winding = Torvolio.CyMath.Util.WindingRule.Odd;
 
-        foreach( Brivelin.CyMath.Vector2 p2 in poly2.Points)
+        foreach( Torvolio.CyMath.Vector2 p2 in poly2.Points)
         {
           retV.Points.Add( di.Points.ReferenceplaneMatrix.MultPoint(p2.x, p2.y, z));
         }
       }
       else
       {
-        foreach( Brivelin.CyMath.Vector3 p in poly.Points)
+        foreach( Torvolio.CyMath.Vector3 p in poly.Points)
           retV.Points.Add( p);
       }
 
@@ -205,7 +205,7 @@ namespace Brivelin.CyCore.Cursors
     }
     catch(System.Exception e)
     {
-      CyUtil.Logging.Log( this, Resource.NotDragRelatedView, e, CyUtil.LoggingType.Error);
+      Torvolio.PrilaZo.Logging.Log( this, ResourceHelper.GetString("NotDragRelatedView"), e, Torvolio.PrilaZo.LoggingType.Error);
     }
   }
 

@@ -1,13 +1,13 @@
 using System; 
 using System.Drawing;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyVisu;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyVisu;
 
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
   #region class CursorMirrow
   // ************************************************************************
@@ -48,42 +48,42 @@ namespace Brivelin.CyCore.Cursors
             {
               if( propObject is BConstructionalElement)
               {
-                Brivelin.CyVisu.Public.ISceneNode vo = (propObject as BConstructionalElement).GetVisualizationObject();
+                Torvolio.CyVisu.Public.ISceneNode vo = (propObject as BConstructionalElement).GetVisualizationObject();
 
                 if( vo != null)
                 {
                   // Uses the world bounding box of the scene node: four edges at min z, four at
                   // max z and four verticals give a 12-edge wire box.
-                  Brivelin.CyVisu.Public.IBounds bounds = vo.WorldBounds;
+                  Torvolio.CyVisu.Public.IBounds bounds = vo.WorldBounds;
                   
                   Vector3 min = bounds.BoxMin;
                   Vector3 max = bounds.BoxMax;
 
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( min.x, min.y, min.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( min.x, min.y, min.z,
                                                                 max.x, min.y, min.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( max.x, min.y, min.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( max.x, min.y, min.z,
                                                                 max.x, max.y, min.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( max.x, max.y, min.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( max.x, max.y, min.z,
                                                                 min.x, max.y, min.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( min.x, max.y, min.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( min.x, max.y, min.z,
                                                                 min.x, min.y, min.z));   
         
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( min.x, min.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( min.x, min.y, max.z,
                                                                 max.x, min.y, max.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( max.x, min.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( max.x, min.y, max.z,
                                                                 max.x, max.y, max.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( max.x, max.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( max.x, max.y, max.z,
                                                                 min.x, max.y, max.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( min.x, max.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( min.x, max.y, max.z,
                                                                 min.x, min.y, max.z));   
         
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( min.x, min.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( min.x, min.y, max.z,
                                                                 min.x, min.y, min.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( max.x, max.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( max.x, max.y, max.z,
                                                                 max.x, max.y, min.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( max.x, min.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( max.x, min.y, max.z,
                                                                 max.x, min.y, min.z));           
-                  Lines3D.Add( new Brivelin.CyMath.Geo3D.Line3( min.x, max.y, max.z,
+                  Lines3D.Add( new Torvolio.CyMath.Geo3D.Line3( min.x, max.y, max.z,
                                                                 min.x, max.y, min.z));     
                 }
               }

@@ -1,14 +1,13 @@
-namespace Brivelin.CyCore.Cursors {
+namespace Torvolio.CyCore.Cursors {
     using System;
     using System.Drawing;
-    using Brivelin.CyMath;
-    using Brivelin.CyMath.Geo2D;
-    using Brivelin.CyMath.Geo3D;
-    using Brivelin.CyCore.Messages;
-    using Brivelin.CyMath.Collections;
-    using Brivelin.CyCore.Tools;
-    using Brivelin.CyCore.Collections;
-    using Brivelin.CyVisu.Public;
+    using Torvolio.CyMath;
+    using Torvolio.CyMath.Geo2D;
+    using Torvolio.CyMath.Geo3D;
+    using Torvolio.CyMath.Collections;
+    using Torvolio.CyCore.Tools;
+    using Torvolio.CyCore.Collections;
+    using Torvolio.CyVisu.Public;
 
     /// <summary>
     /// Cursor for rotation tool

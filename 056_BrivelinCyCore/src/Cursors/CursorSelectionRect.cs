@@ -1,12 +1,11 @@
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
     using System.Drawing;
-    using Brivelin.CyMath;
-    using Brivelin.CyCore.Messages;
-    using Brivelin.CyMath.Collections;
-    using Brivelin.CyCore.Tools;
-    using Brivelin.CyCore.Collections;
-    using Brivelin.CyVisu.Public;
+    using Torvolio.CyMath;
+    using Torvolio.CyMath.Collections;
+    using Torvolio.CyCore.Tools;
+    using Torvolio.CyCore.Collections;
+    using Torvolio.CyVisu.Public;
 
     /// <summary>
     /// Cursor for selection rectangle

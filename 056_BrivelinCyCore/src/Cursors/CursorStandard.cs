@@ -1,13 +1,12 @@
-namespace Brivelin.CyCore.Cursors
+namespace Torvolio.CyCore.Cursors
 {
 	using System.Drawing;
-	using Brivelin.CyMath;
-	using Brivelin.CyMath.Geo2D;
-	using Brivelin.CyCore.Messages;
-	using Brivelin.CyMath.Collections;
-	using Brivelin.CyCore.Tools;
-	using Brivelin.CyCore.Collections;
-	using Brivelin.CyVisu.Public;
+	using Torvolio.CyMath;
+	using Torvolio.CyMath.Geo2D;
+	using Torvolio.CyMath.Collections;
+	using Torvolio.CyCore.Tools;
+	using Torvolio.CyCore.Collections;
+	using Torvolio.CyVisu.Public;
 
 	/// <summary>
 	/// Standard cursor (cross wire, rubber line, rectangle)

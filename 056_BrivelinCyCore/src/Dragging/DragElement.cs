@@ -1,20 +1,19 @@
 using System;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
-using Brivelin.CyCore.Managers;
-using Brivelin.CyCore.Text;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
+using Torvolio.CyCore.Text;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
 
-namespace Brivelin.CyCore.Dragging
+namespace Torvolio.CyCore.Dragging
 {
 #region class DragElement
 
 [Serializable()]
-public class DragElement : BConstructionalElement, Brivelin.CyCore.Text.IItemTextProvider
+public class DragElement : BConstructionalElement, Torvolio.CyCore.Text.IItemTextProvider
 {
 #region constructor
 

@@ -1,9 +1,9 @@
 using System;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu.Drawing;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu.Drawing;
 
-namespace Brivelin.CyCore.Dragging
+namespace Torvolio.CyCore.Dragging
 {
   #region class DragPoint
 // ************************************************************************

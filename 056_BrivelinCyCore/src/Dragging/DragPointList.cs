@@ -1,9 +1,9 @@
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 using System.Collections.Generic;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo3D;
 
-namespace Brivelin.CyCore.Dragging
+namespace Torvolio.CyCore.Dragging
 {
   #region class DragPointList
   // ************************************************************************

@@ -1,10 +1,9 @@
 using System;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore.ExportData;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.CyGUI.Base;
 
-namespace Brivelin.CyCore.Export
+namespace Torvolio.CyCore.Export
 {
     #region ReportData
 

@@ -5,13 +5,11 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using Infragistics.Win;
 using Infragistics.Win.Misc;
-using Brivelin.CyCore.Forms;
-using Brivelin.CyCore.Actions;
-using Brivelin.CyCore.Export;
-using Brivelin.CyGUI;
-using Brivelin.PrilaZo.IO;
+using Torvolio.CyCore.Export;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo.IO;
 
-namespace Brivelin.CyCore.Export
+namespace Torvolio.CyCore.Export
 {
     /// <summary>
     /// User control for editing report settings.
@@ -26,7 +24,7 @@ namespace Brivelin.CyCore.Export
         private System.ComponentModel.IContainer components;
         private System.Windows.Forms.CheckBox chk_LaunchApp;
         private System.Windows.Forms.Label lbl_LaunchApp;
-        private Brivelin.CyGUI.Controls.PathLabel lbl_TemplateFile;
+        private Torvolio.CyGUI.Controls.PathLabel lbl_TemplateFile;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox1;
         private Infragistics.Win.Misc.UltraButton ultraButton1;
 
@@ -138,7 +136,7 @@ namespace Brivelin.CyCore.Export
             this.ultraButton1 = new Infragistics.Win.Misc.UltraButton();
             this.chk_LaunchApp = new System.Windows.Forms.CheckBox();
             this.lbl_LaunchApp = new System.Windows.Forms.Label();
-            this.lbl_TemplateFile = new Brivelin.CyGUI.Controls.PathLabel();
+            this.lbl_TemplateFile = new Torvolio.CyGUI.Controls.PathLabel();
             ((System.ComponentModel.ISupportInitialize)(this.ultraGroupBox1)).BeginInit();
             this.ultraGroupBox1.SuspendLayout();
             this.SuspendLayout();

@@ -1,15 +1,14 @@
 using System;
 using System.Windows.Forms;
-using Brivelin.CyCore.Export;
-using Brivelin.CyCore.Actions;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Docking;
-using Brivelin.CyVisu.Sheet.Plugin;
-using Brivelin.PrilaZo.IO;
+using Torvolio.CyCore.Export;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Docking;
+using Torvolio.CyVisu.Sheet.Plugin;
+using Torvolio.PrilaZo.IO;
 using System.IO;
 
-namespace Brivelin.CyCore.Export
+namespace Torvolio.CyCore.Export
 {
     /// <summary>
     /// Dialog page for report settings.
@@ -84,7 +83,7 @@ namespace Brivelin.CyCore.Export
         {
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(ReportDataPage));
 
-            this.reportDataControl = new Brivelin.CyCore.Export.ReportDataControl();
+            this.reportDataControl = new Torvolio.CyCore.Export.ReportDataControl();
 
             ((System.ComponentModel.ISupportInitialize)(this)).BeginInit();
             this.SuspendLayout();
@@ -115,7 +114,7 @@ namespace Brivelin.CyCore.Export
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
@@ -124,18 +123,18 @@ namespace Brivelin.CyCore.Export
                 // The guard must be cleared before the early return, or every later call would
                 // return None.
                 updatingDialogData = false;
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             UpdateDialogDataResult retVal;
 
             if (updateDialogData)
             {
-                retVal = UpdateDialogDataResult.DialogToDataSuccessful;
+                retVal = UpdateDialogDataResult.DataValidated;
             }
             else
             {
-                retVal = UpdateDialogDataResult.DataToDialogSuccessful;
+                retVal = UpdateDialogDataResult.DialogUpdated;
             }
             updatingDialogData = false;
             return retVal;

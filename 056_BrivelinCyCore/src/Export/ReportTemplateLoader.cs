@@ -1,18 +1,17 @@
-using Brivelin.CyCore;
-using Brivelin.CyCore.ExportData;
+using Torvolio.CyCore;
 
 
-namespace Brivelin.CyCore.Export
+namespace Torvolio.CyCore.Export
 {
 	/// <summary>
 	/// Loader for report templates.
 	/// </summary>
-	public class ReportTemplateLoader: Brivelin.PrilaZo.IO.ILoader
+	public class ReportTemplateLoader: Torvolio.PrilaZo.IO.ILoader
 	{
         /// <summary>
         /// Capacity of one, matching the single template type added in the constructor.
         /// </summary>
-        private Brivelin.PrilaZo.IO.FileTypeDescriptionList supportedFileTypes = new Brivelin.PrilaZo.IO.FileTypeDescriptionList(1);
+        private Torvolio.PrilaZo.IO.FileTypeDescriptionList supportedFileTypes = new Torvolio.PrilaZo.IO.FileTypeDescriptionList(1);
 
         /// <summary>
         /// Constructor
@@ -20,7 +19,7 @@ namespace Brivelin.CyCore.Export
         public ReportTemplateLoader()
         {
             // Only ".lbl" templates are offered by this loader.
-            this.supportedFileTypes.Add(new Brivelin.PrilaZo.IO.FileTypeDescription(ResourceHelper.GetString("FileTypeDescriptionReportTemplate"), ".lbl"));
+            this.supportedFileTypes.Add(new Torvolio.PrilaZo.IO.FileTypeDescription(ResourceHelper.GetString("FileTypeDescriptionReportTemplate"), ".lbl"));
         }
 
         #region ILoader Members
@@ -39,7 +38,7 @@ namespace Brivelin.CyCore.Export
         /// <summary>
         /// Collection of supported file types that the loader can load.
         /// </summary>
-        public virtual Brivelin.PrilaZo.IO.FileTypeDescriptionList SupportedFileTypes
+        public virtual Torvolio.PrilaZo.IO.FileTypeDescriptionList SupportedFileTypes
         {
             get
             {

@@ -1,22 +1,19 @@
 using System;
 using System.IO;
-using Brivelin.CyCore.Modifications;
 using System.Windows.Forms;
-using Brivelin.PrilaZo.Operations;
-using Brivelin.PrilaZo.IO;
-using evrilix.Reporting;
-using Brivelin.CyCore.Collections;
+using Torvolio.PrilaZo.IO;
+using evrilix.ListLabel14;
+using Torvolio.CyCore.Collections;
 using System.Data;
-using Brivelin.CyCore.ExportData;
-using Brivelin.CyGUI;
-using Brivelin.PrilaZo;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo;
 
-namespace Brivelin.CyCore.Export
+namespace Torvolio.CyCore.Export
 {
 	/// <summary>
 	/// Internal writer for reports.
 	/// </summary>
-	public class ReportWriter : IReportWriter, Brivelin.PrilaZo.IO.IWriter
+	public class ReportWriter : IReportWriter, Torvolio.PrilaZo.IO.IWriter
 	{
         //Internal Variables
 
@@ -77,7 +74,7 @@ namespace Brivelin.CyCore.Export
             }
         }
 
-        private void LstLabel_ExpressionError(object sender, evrilix.Reporting.ExpressionErrorEventArgs e)
+        private void LstLabel_ExpressionError(object sender, evrilix.ListLabel14.ExpressionErrorEventArgs e)
         {
         }
 
@@ -167,7 +164,7 @@ namespace Brivelin.CyCore.Export
                 }
                 catch (Exception t)
                 {
-                    if (t.GetType() == typeof(evrilix.Reporting.LL_CannotCreateTempFile_Exception))
+                    if (t.GetType() == typeof(evrilix.ListLabel14.LL_CannotCreateTempFile_Exception))
                     {
                         DialogResult result = MessageBox.Show(ResourceHelper.GetString("MessageErrorTempFile").Replace("%1", Props.ExportFile));
                         return ExportError.PrintErrorExportFile;
@@ -201,7 +198,7 @@ namespace Brivelin.CyCore.Export
 
         private ExportError Configure()
         {
-            lstLabel = new evrilix.Reporting.ListLabel();
+            lstLabel = new evrilix.ListLabel14.ListLabel();
 
             // The designer language is chosen from the culture name. Any other culture keeps the
             // library default.
@@ -211,17 +208,17 @@ namespace Brivelin.CyCore.Export
             {
                 case ("en-US"):
                     {
-                        lstLabel.Language = evrilix.Reporting.LlLanguage.German;
+                        lstLabel.Language = evrilix.ListLabel14.LlLanguage.German;
                         break;
                     }
                 case ("ja-JP"):
                     {
-                        lstLabel.Language = evrilix.Reporting.LlLanguage.English;
+                        lstLabel.Language = evrilix.ListLabel14.LlLanguage.English;
                         break;
                     }
                 case ("zh-CN"):
                     {
-                        lstLabel.Language = evrilix.Reporting.LlLanguage.French;
+                        lstLabel.Language = evrilix.ListLabel14.LlLanguage.French;
                         break;
                     }
                 default:
@@ -231,8 +228,8 @@ namespace Brivelin.CyCore.Export
             }
 
             lstLabel.DefinePrintOptions += new DefinePrintOptionsHandler(DefineOptions);
-            lstLabel.ExpressionError += new evrilix.Reporting.ExpressionErrorHandler(LstLabel_ExpressionError);
-            lstLabel.AutoDefineNewPage += new evrilix.Reporting.AutoDefineNewPageHandler(LstLabel_AutoDefineNewPage);
+            lstLabel.ExpressionError += new evrilix.ListLabel14.ExpressionErrorHandler(LstLabel_ExpressionError);
+            lstLabel.AutoDefineNewPage += new evrilix.ListLabel14.AutoDefineNewPageHandler(LstLabel_AutoDefineNewPage);
 
             lstLabel.LicensingInfo = @"LICENSE_KEY_PLACEHOLDER";
 
@@ -288,7 +285,7 @@ namespace Brivelin.CyCore.Export
             }
             catch (Exception t)
             {
-                if (t.GetType() == typeof(evrilix.Reporting.LL_User_Aborted_Exception))
+                if (t.GetType() == typeof(evrilix.ListLabel14.LL_User_Aborted_Exception))
                     return ExportError.UserAborted;
             }
             return ExportError.None;
@@ -348,7 +345,7 @@ namespace Brivelin.CyCore.Export
             }
         }
 
-        WriterOptions Brivelin.PrilaZo.IO.IWriter.WriterOptions
+        WriterOptions Torvolio.PrilaZo.IO.IWriter.WriterOptions
         {
             get { return options; }
         }

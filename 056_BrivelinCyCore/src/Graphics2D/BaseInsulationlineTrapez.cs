@@ -1,18 +1,17 @@
 using System;
 using System.Collections;
 using System.Runtime.Serialization;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Dragging;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.WorldHost;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Dragging;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
 
-namespace Brivelin.CyCore.Graphics2D {
+namespace Torvolio.CyCore.Graphics2D {
 	/// <summary>
 	/// Base Insulation 2D line in world space.
 	/// </summary>
@@ -65,7 +64,7 @@ namespace Brivelin.CyCore.Graphics2D {
 			if(points != null) {
 				// Only these two drag types get the extra points, letting the user move each end
 				// of the second line separately.
-				if(type == DragPoint.eType.standard || type == DragPoint.eType.touch_point) {
+				if(type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point) {
 					points.Add(new DragPoint() { Type = DragPoint.eType.change_coordinates,
 						 LinkPoint1 = this.secendLine.p1, LinkPoint2 = null, IsModified = false });
 					points.Add(new DragPoint() { Type = DragPoint.eType.change_coordinates,
@@ -276,11 +275,7 @@ namespace Brivelin.CyCore.Graphics2D {
 		/// <returns>A string with the type name.</returns>
 		public override string GetTypeName(TypeNameCase nameCase) {
 			switch(nameCase) {
-				case TypeNameCase.UpperCase :
-					return ResourceHelper.GetString("BaseInterlineTypeNameL");
-				case TypeNameCase.LowerCase :
-					return ResourceHelper.GetString("BaseInterlineTypeNameL");
-				case TypeNameCase.CapitalizedCase :
+				case TypeNameCase.Singular :
 					return ResourceHelper.GetString("BaseInterlineTypeNameL");
 				default :
 					return base.GetTypeName(nameCase);

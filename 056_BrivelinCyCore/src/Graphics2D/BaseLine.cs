@@ -1,18 +1,18 @@
 using System;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Dragging;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Dragging;
 
 using System.Runtime.Serialization;
 
-namespace Brivelin.CyCore.Graphics2D
+namespace Torvolio.CyCore.Graphics2D
 {
 	/// <summary>
 	/// A straight line stored as two world-space endpoints. The transformation origin is placed at
@@ -47,7 +47,7 @@ namespace Brivelin.CyCore.Graphics2D
 			
 			// A deviation style is set up only for the deviation line style. For every other style
 			// it stays null, and ComputeScaleDeviation then does nothing.
-			if (p.LineProps.LineStyle == LineStyle.DEVIATION)
+			if (p.LineProps.LineStyle == LineStyle.Deviation)
 			{
 				deviationStyle = DrawUtil.GdiDeviationLineStyleList.GetGDIDeviationStyle(p.LineProps.PenStyle).Clone() as GDIDeviationLineStyle;
 			}
@@ -152,7 +152,7 @@ namespace Brivelin.CyCore.Graphics2D
 			ViewManSection section = viewMan as ViewManSection;
 			// Section views get their own insert calls. The plain style uses the non-clipping
 			// variant there, while other views use the normal clipped insert.
-			if (this.LineProps.LineProps.LineStyle == LineStyle.DEVIATION)
+			if (this.LineProps.LineProps.LineStyle == LineStyle.Deviation)
 			{
 				if (section != null) {section.InsertDeviationLineSegment(this, 
 				                                                         this.startPoint, 
@@ -248,18 +248,18 @@ namespace Brivelin.CyCore.Graphics2D
 			{			
 				switch (nameCase)
 				{
-					case TypeNameCase.plural:   	return ResourceHelper.GetString(A.PP.L(70954));
-					case TypeNameCase.singular: 	return ResourceHelper.GetString(A.PP.L(70954));
-					case TypeNameCase.technical:	return ResourceHelper.GetString(A.PP.L(70954));
+					case TypeNameCase.Plural:   	return ResourceHelper.GetString(A.PP.L(70954));
+					case TypeNameCase.Singular: 	return ResourceHelper.GetString(A.PP.L(70954));
+					case TypeNameCase.Technical:	return ResourceHelper.GetString(A.PP.L(70954));
 					default: 						return base.GetTypeName(nameCase);
 				}
 			}
 			
 			switch (nameCase)
 			{
-				case TypeNameCase.plural:   	return ResourceHelper.GetString(A.PP.L(71782));
-				case TypeNameCase.singular: 	return ResourceHelper.GetString(A.PP.L(1686));
-				case TypeNameCase.technical:	return ResourceHelper.GetString(A.PP.L(71716));
+				case TypeNameCase.Plural:   	return ResourceHelper.GetString(A.PP.L(71782));
+				case TypeNameCase.Singular: 	return ResourceHelper.GetString(A.PP.L(1686));
+				case TypeNameCase.Technical:	return ResourceHelper.GetString(A.PP.L(71716));
 				default: 						return base.GetTypeName(nameCase);
 			}
 		}
@@ -310,7 +310,7 @@ namespace Brivelin.CyCore.Graphics2D
 			}
 				
 				
-			if (LineProps.LineProps.LineStyle == LineStyle.DEVIATION)
+			if (LineProps.LineProps.LineStyle == LineStyle.Deviation)
 			{
 				// The style is fetched again because the applied data may have changed the pen
 				// style. The scale is then recomputed from the current deviation height.
@@ -345,7 +345,7 @@ namespace Brivelin.CyCore.Graphics2D
 		
 		public override DragPointList GetDragPoints(DragPoint.eType type)
 		{
-			if (type == DragPoint.eType.normal_point || type == DragPoint.eType.touch_point)
+			if (type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point)
 			{
 				// Each drag point links to the live endpoint object, so dragging one edits this
 				// line's geometry directly.

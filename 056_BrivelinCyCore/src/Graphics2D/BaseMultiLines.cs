@@ -1,18 +1,18 @@
 using System;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore.Collections;
 
 using System.Runtime.Serialization;
 
 
 
-namespace Brivelin.CyCore.Graphics2D
+namespace Torvolio.CyCore.Graphics2D
 {
 	/// <summary>
 	/// A group of straight lines handled as one object with a single set of line properties.
@@ -180,9 +180,9 @@ namespace Brivelin.CyCore.Graphics2D
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.plural:   	return ResourceHelper.GetString(A.PP.L(73308));
-				case TypeNameCase.singular: 	return ResourceHelper.GetString(A.PP.L(1713));
-				case TypeNameCase.technical:	return ResourceHelper.GetString(A.PP.L(73265));
+				case TypeNameCase.Plural:   	return ResourceHelper.GetString(A.PP.L(73308));
+				case TypeNameCase.Singular: 	return ResourceHelper.GetString(A.PP.L(1713));
+				case TypeNameCase.Technical:	return ResourceHelper.GetString(A.PP.L(73265));
 				default: 						return base.GetTypeName(nameCase);
 			}
 		}

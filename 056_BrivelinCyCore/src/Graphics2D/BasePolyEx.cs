@@ -2,23 +2,28 @@ using System;
 using System.Collections;
 using System.Runtime.Serialization;
 using System.Xml.Serialization;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Base.Base2D;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.V2D;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyCore;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Base.Base2D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.V2D;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyCore;
 
-namespace Brivelin.CyCore.Graphics2D {
+namespace Torvolio.CyCore.Graphics2D {
 	[System.Serializable]
     public partial class BasePolyEx : BaseObject, IGrapics2DElement, IToggleOffsetProvider {
 
         protected Poly3Ex poly;
+        // the serialization key of the polygon and the resource names of the type names
+        private const string strPoly = "Poly";
+        private const string ShortTypeName = "BasePolyEx.ShortTypeName";
+        private const string LongTypeName = "BasePolyEx.LongTypeName";
+        private const string TreeViewTypeName = "BasePolyEx.TreeViewTypeName";
         #region Constructors
         /// <summary>
         /// Multi-contour form of BasePoly; the first contour alone sets the origin, size and angle,
@@ -291,4 +296,4 @@ namespace Brivelin.CyCore.Graphics2D {
 
         #endregion Public Properties
     } // BasePolyEx
-} // Namespace Brivelin.CyCore.Graphics2D
+} // Namespace Torvolio.CyCore.Graphics2D

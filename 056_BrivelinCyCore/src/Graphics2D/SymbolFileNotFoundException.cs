@@ -1,6 +1,6 @@
 using System.Reflection;
 
-namespace   Brivelin.CyCore.Graphics2D
+namespace   Torvolio.CyCore.Graphics2D
 {
 #region SymbolFileNotFoundException
 // ************************************************************************
@@ -8,7 +8,7 @@ namespace   Brivelin.CyCore.Graphics2D
 /// <summary>
 ///   Eine Ausnahmebehandlungsklasse zum Behandeln von Fehlern, die innerhalb der Anwendung auftreten, die keiner Standardausnahme zugeordnet sind.
 /// </summary>
-public class SymbolFileNotFoundException : Brivelin.PrilaZo.BaseUserException, Serialization.IDocumentException, Brivelin.PrilaZo.IO.IChunkedFileException
+public class SymbolFileNotFoundException : Torvolio.PrilaZo.BaseUserException, Serialization.IDocumentException, Torvolio.PrilaZo.IO.IChunkedFileException
 {
   /// <summary>
   /// Every public constructor passes the caller's assembly and turns auto-logging on, so each
@@ -56,7 +56,7 @@ internal SymbolFileNotFoundException (string message,
     Initialize(callingAssembly);
 
     if (autoLogging)
-      CyUtil.Logging.Log(null, Message, CyUtil.LoggingType.Fatal);
+      Torvolio.PrilaZo.Logging.Log(null, Message, Torvolio.PrilaZo.LoggingType.Fatal);
   }
 
 
@@ -87,12 +87,12 @@ internal SymbolFileNotFoundException (string message,
 
   #region IChunkedFileException Member
 
-  public Brivelin.PrilaZo.IO.FileChunk FileChunk
+  public Torvolio.PrilaZo.IO.FileChunk FileChunk
   {
     get { return _FileChunk; }
     set { _FileChunk = value; }
   }
-  Brivelin.PrilaZo.IO.FileChunk _FileChunk;
+  Torvolio.PrilaZo.IO.FileChunk _FileChunk;
 
   /// <summary>
   /// Settable by whoever catches the exception, to record which foil the failure belongs to.

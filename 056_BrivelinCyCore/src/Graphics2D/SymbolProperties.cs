@@ -1,15 +1,15 @@
-using Brivelin.CyGUI.Base;
-using Brivelin.CyMath;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
 using System.Runtime.Serialization;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
 
-namespace Brivelin.CyCore.Graphics2D
+namespace Torvolio.CyCore.Graphics2D
 {
 #region SymbolProperties
 
 [System.Serializable]
-  public class SymbolProperties : BaseProperties, Brivelin.CyGUI.Base.ICyDialogPageProvider
+  public class SymbolProperties : BaseProperties, Torvolio.CyGUI.Base.ICyDialogPageProvider
   {
 
   #region public SymbolProperties
@@ -36,7 +36,7 @@ namespace Brivelin.CyCore.Graphics2D
     // The base constructor has already run with source before this check, so a null source may
     // fail there first.
     if (source == null)
-      throw new Brivelin.PrilaZo.BaseArgumentNullException("source");
+      throw new Torvolio.PrilaZo.BaseArgumentNullException("source");
 
     source._CopyValuesTo( this);
   }
@@ -67,10 +67,10 @@ namespace Brivelin.CyCore.Graphics2D
 
   #region CopyValuesTo
 
-  public override void CopyValuesTo( Brivelin.CyGUI.Base.CyDialogData destination)
+  public override void CopyValuesTo( Torvolio.CyGUI.Base.CyDialogData destination)
   {
     if (destination == null)
-      throw new Brivelin.PrilaZo.BaseArgumentNullException("destination");
+      throw new Torvolio.PrilaZo.BaseArgumentNullException("destination");
 
     // Copying onto itself would change nothing, so it returns early.
     if (destination == this)
@@ -78,7 +78,7 @@ namespace Brivelin.CyCore.Graphics2D
 
     SymbolProperties subXY = destination as SymbolProperties;
     if (subXY == null)
-      throw new Brivelin.PrilaZo.BaseArgumentException("Es kann nur auf SubXYProperties kopiert werden.");
+      throw new Torvolio.PrilaZo.BaseArgumentException("Es kann nur auf SubXYProperties kopiert werden.");
 
     _CopyValuesTo(subXY);
   }

@@ -5,32 +5,31 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Text;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.PrilaZo.Serialization;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Xml;
-using Brivelin.CyCore.Serialization;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.Text;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyVisu.Util;
-using Brivelin.CyVisu.Collections;
-using Brivelin.CyVisu.Files;
-using Brivelin.CySolid;
-using Brivelin.CySolid.Visualization;
-using Brivelin.CySolid.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.PrilaZo.Serialization;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyCore.Text;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.Util;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Files;
+using Torvolio.CySolid;
+using Torvolio.CySolid.Visualization;
+using Torvolio.CySolid.Collections;
 
-namespace Brivelin.CyCore.Graphics3D
+namespace Torvolio.CyCore.Graphics3D
 {
 	[Serializable()] 
 	public class BMeshObject : BConstructionalElement, IItemTextProvider
@@ -75,7 +74,7 @@ namespace Brivelin.CyCore.Graphics3D
 			transformation.CopyValuesFrom( visualizationObject.WorldTransform );
             // The path is stored relative to the default object paths when possible. If no
             // relative path is found, it falls back to the path as given.
-            fileName = IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetRelativePath(objectFileName);
+            fileName = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(objectFileName);
             if( fileName == null || fileName == string.Empty ) {
                 fileName = objectFileName;
             }
@@ -117,7 +116,7 @@ namespace Brivelin.CyCore.Graphics3D
                 fileName = string.Empty;
             }
             else {
-                fileName = IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetRelativePath(objectFileName);
+                fileName = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(objectFileName);
                 if( fileName == null || fileName == string.Empty ) {
                     fileName = objectFileName;
                 }
@@ -190,7 +189,7 @@ namespace Brivelin.CyCore.Graphics3D
                 if( buffer == null ) {
                     throw new ObjectFileNotFoundException( "MeshObjectContentsNotFound", filenameAsLoaded );
                 }
-                ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.ObjectFile].FindLoaderByExtension("cyg") as ISceneNodeLoader;
+                ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Object].FindLoaderByExtension("cyg") as ISceneNodeLoader;
                 if( loader == null ) {
                     throw new ObjectFileNotFoundException( "MeshObjectContentsNotFound", filenameAsLoaded );
                 }
@@ -293,9 +292,9 @@ namespace Brivelin.CyCore.Graphics3D
                     // Each axis is scaled so the mesh matches the entered Width, Depth and Height;
                     // an extent near zero keeps factor 1 so a flat mesh is never divided by zero.
                     // Example: extent x 2.0 and Width 3.0 give sx = 1.5.
-                    double sx = Brivelin.CyMath.Util.NearZero(worldExt.x) ? 1.0 : moProps.Width / worldExt.x;
-                    double sy = Brivelin.CyMath.Util.NearZero(worldExt.y) ? 1.0 : moProps.Depth / worldExt.y;
-                    double sz = Brivelin.CyMath.Util.NearZero(worldExt.z) ? 1.0 : moProps.Height / worldExt.z;
+                    double sx = Torvolio.CyMath.Util.NearZero(worldExt.x) ? 1.0 : moProps.Width / worldExt.x;
+                    double sy = Torvolio.CyMath.Util.NearZero(worldExt.y) ? 1.0 : moProps.Depth / worldExt.y;
+                    double sz = Torvolio.CyMath.Util.NearZero(worldExt.z) ? 1.0 : moProps.Height / worldExt.z;
                     visualizationObject.TransformControl.PreScaleBy( sx, sy, sz );
                     // The same scale goes into the mesh's transform control and into the stored
                     // transformation, so both stay in step.
@@ -316,7 +315,7 @@ namespace Brivelin.CyCore.Graphics3D
                     // terrain, DropToFoil puts the bottom on the terrain. None, or any other
                     // value, leaves dz at 0.
                     switch( moProps.DropMode ) {
-                        case DropMode.DropToRoof:
+                        case DropMode.Ceiling:
                             dz = rz - visualizationObject.WorldBounds.BoxMax.z;
                             break;
                         case DropMode.FixedHeight:
@@ -324,7 +323,7 @@ namespace Brivelin.CyCore.Graphics3D
                             // 1.0 + 0.5 - 2.0 = -0.5.
                             dz = fz + moProps.HeightFloor - minz;
                             break;
-                        case DropMode.DropToFoil:
+                        case DropMode.Floor:
                             dz = fz - minz;
                             break;
                         case DropMode.None:
@@ -356,7 +355,7 @@ namespace Brivelin.CyCore.Graphics3D
             // OnAppliedData.
             if( FlagSet.AnyFlagsSet( modification, Modifications.MoveX | Modifications.MoveY | Modifications.MoveZ ) ) {
                 if( Props != null ) {
-                    if( Props.DropMode == DropMode.DropToRoof ) {
+                    if( Props.DropMode == DropMode.Ceiling ) {
                         retVal.z = visualizationObject.WorldBounds.BoxMax.z;
                     }
                     else {
@@ -374,11 +373,11 @@ namespace Brivelin.CyCore.Graphics3D
                 // Each drop mode gives the tool a matching height constraint. None gives no
                 // constraint. Any other mode, or missing properties, falls back to the base class.
                 switch( moProps.DropMode ) {
-                    case DropMode.DropToRoof:
+                    case DropMode.Ceiling:
                         return new ToolConstraintDropLevel( false );
                     case DropMode.FixedHeight:
                         return new ToolConstraintFixedLevel( moProps.HeightFloor );
-                    case DropMode.DropToFoil:
+                    case DropMode.Floor:
                         return new ToolConstraintDropLevel( true );
                     case DropMode.None:
                         return null;
@@ -466,9 +465,7 @@ namespace Brivelin.CyCore.Graphics3D
                         Vector3 r = new Vector3();
                         Vector3 s = new Vector3();
                         Vector3 sh = new Vector3();
-                        // The result in valid is not checked, so a matrix that does not decompose
-                        // still goes on to the rotation.
-                        bool valid = Matrix4.Decompose( this.transformation.Matrix, t, r, s, sh );
+                        Matrix4.Decompose( this.transformation.Matrix, t, r, s, sh );
                         Matrix4 rot = new Matrix4();
                         rot.InitAxisRotated( new Vector3( 0.0, 0.0, 1.0 ), s.z );
                         objList.Transform( rot );
@@ -579,19 +576,19 @@ namespace Brivelin.CyCore.Graphics3D
                 if( serializationContext.CurrentWriter is DocumentWriter ) {
                     DocumentWriter docWriter = serializationContext.CurrentWriter as DocumentWriter;
                     FileEmbeddingType writingType = (FileEmbeddingType)docWriter.WriterOptions["FileEmbedding"];
-                    if( writingType == FileEmbeddingType.All ) {
+                    if( writingType == FileEmbeddingType.Always ) {
                         doWriteFile = true;
                     }
-                    else if( writingType == FileEmbeddingType.None ) {
+                    else if( writingType == FileEmbeddingType.Never ) {
                         doWriteFile = false;
                     }
-                    else if( writingType == FileEmbeddingType.NonStandard || writingType == FileEmbeddingType.AllowForeignFormat ) {
+                    else if( writingType == FileEmbeddingType.OnlyIfNotLocal ) {
                         // embed if the file is not in one of the default directories
-                        doWriteFile = ( IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetAbsolutePath( fileName ) == null);
+                        doWriteFile = ( IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath( fileName ) == null);
                     }
                     // embedding is only supported in the native format for meshes, i.e. *.cyg
                     if( doWriteFile ) {
-                        ISceneNodeWriter writer = IOManager.IORegistry[CyFileType.ObjectFile].FindWriterByExtension( "cyg" ) as ISceneNodeWriter;
+                        ISceneNodeWriter writer = IOManager.IORegistry[CyFileType.Object].FindWriterByExtension( "cyg" ) as ISceneNodeWriter;
                         if( writer != null ) {
                             MemoryStream ms = new MemoryStream();
                             // If the cyg writer is missing or fails, fileEmbedded is written as
@@ -619,28 +616,28 @@ namespace Brivelin.CyCore.Graphics3D
             return new BMeshObject( this );
         }
         
-        public override string GetTypeName( Brivelin.CyGUI.Base.TypeNameCase nameCase )
+        public override string GetTypeName( Torvolio.CyGUI.Base.TypeNameCase nameCase )
         {
             switch (nameCase) {
-                case Brivelin.CyGUI.Base.TypeNameCase.Singular:
+                case Torvolio.CyGUI.Base.TypeNameCase.Singular:
                     return ResourceHelper.GetString( "MeshObjectName" );
-                case Brivelin.CyGUI.Base.TypeNameCase.Plural :
+                case Torvolio.CyGUI.Base.TypeNameCase.Plural :
                     return ResourceHelper.GetString( "MeshObjectNamePlural" );                
-                case Brivelin.CyGUI.Base.TypeNameCase.Unnamed:
+                case Torvolio.CyGUI.Base.TypeNameCase.Unnamed:
                     return ResourceHelper.GetString( "MeshObjectNameUnnamed" );
                 default:
                     return base.GetTypeName( nameCase );
             }
         }
         
-        public override IList PreparePageDialog( Brivelin.CyGUI.Base.CyDialogPageArgs args )
+        public override IList PreparePageDialog( Torvolio.CyGUI.Base.CyDialogPageArgs args )
         {
             if( args.PageDialog == null ) {
                 return null;
             }
             ( (System.Windows.Forms.Control)args.PageDialog ).Text = Props.ObjectName;
             IList list = AddDialogPages( args );
-            args.PageDialog.DataEventHandling = PageEventHandlingType.AllSheets;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
             return list;
         }
 
@@ -668,7 +665,7 @@ namespace Brivelin.CyCore.Graphics3D
                 IFileChunkCollection chunks = visualizationObject.NonVisualChunks;
                 if( chunks != null ) {
                     foreach( FileChunk fc in chunks ) {
-                        if( fc.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_INFO ) {
+                        if( fc.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_INFO ) {
                             // Only info chunks that decode give tooltip data. A later info chunk
                             // replaces an earlier one. If the result is empty, the base tooltip is
                             // used.
@@ -760,22 +757,22 @@ namespace Brivelin.CyCore.Graphics3D
 			Vector3 c8 = new Vector3( max.x, min.y, max.z );
 			foreach( Plane p in clippingPlanes ) {
 				if( p != null ) {
-					Brivelin.CyMath.Util.PlaneSide res = p.GetPlaneSide( c1 );
-					if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+					Torvolio.CyMath.Util.PlaneSide res = p.GetPlaneSide( c1 );
+					if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 						res = p.GetPlaneSide( c2 );
-						if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+						if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 							res = p.GetPlaneSide( c3 );
-							if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+							if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 								res = p.GetPlaneSide( c4 );
-								if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+								if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 									res = p.GetPlaneSide( c5 );
-									if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+									if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 										res = p.GetPlaneSide( c6 );
-										if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+										if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 											res = p.GetPlaneSide( c7 );
-											if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+											if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 												res = p.GetPlaneSide( c8 );
-												if( res != Brivelin.CyMath.Util.PlaneSide.Inside && res != Brivelin.CyMath.Util.PlaneSide.On ) {
+												if( res != Torvolio.CyMath.Util.PlaneSide.Inside && res != Torvolio.CyMath.Util.PlaneSide.On ) {
 													return false;
 												}
 											}
@@ -954,7 +951,7 @@ namespace Brivelin.CyCore.Graphics3D
             }
             catch {
                 replacement2D = null;
-                Brivelin.PrilaZo.Logging.Log( this, "MeshObjectReplacement2D", "The 2D replacement of the mesh object could not be loaded.", Brivelin.PrilaZo.LoggingType.Error );
+                Torvolio.PrilaZo.Logging.Log( this, "MeshObjectReplacement2D", "The 2D replacement of the mesh object could not be loaded.", Torvolio.PrilaZo.LoggingType.Error );
             }
         }
         private void GenerateMeshObjectProperties()

@@ -1,10 +1,10 @@
-namespace Brivelin.CyCore.Graphics3D
+namespace Torvolio.CyCore.Graphics3D
 {
 	using System;
 	
 	
-	using Brivelin.CyMath;
-	using Brivelin.PrilaZo;
+	using Torvolio.CyMath;
+	using Torvolio.PrilaZo;
 	
 	
 	/// <summary>
@@ -28,12 +28,12 @@ namespace Brivelin.CyCore.Graphics3D
 		/// Initialize a new instance of the Brivelin.CyCore.Graphics3D.Replacement2D class.
 		/// </summary>
 		/// <param name="v2DObjects">A collection of copies of V2DObject instances.</param>
-		public Replacement2D(Brivelin.CyCore.V2D.V2DObjectList v2DObjects)
+		public Replacement2D(Torvolio.CyCore.V2D.V2DObjectList v2DObjects)
 		{
 			// Entries are added by reference; only the list itself is new.
 			if(v2DObjects == null)
 				throw new BaseArgumentNullException("v2DObjects");
-			this.v2DObjects = new Brivelin.CyCore.V2D.V2DObjectList(v2DObjects.Count);
+			this.v2DObjects = new Torvolio.CyCore.V2D.V2DObjectList(v2DObjects.Count);
 			if(v2DObjects.Count > 0)
 				this.v2DObjects.AddRange(v2DObjects);
 		}
@@ -50,14 +50,14 @@ namespace Brivelin.CyCore.Graphics3D
 				// Each entry is cloned and given new line and fill properties, so disposing this
 				// instance cannot dispose those of the source.
 				this.v2DObjects = new V2D.V2DObjectList(source.v2DObjects.Count);
-				foreach(Brivelin.CyCore.V2D.V2DObject obj in source.v2DObjects)
+				foreach(Torvolio.CyCore.V2D.V2DObject obj in source.v2DObjects)
 				{
 					V2D.V2DObject cpy = (V2D.V2DObject) obj.Clone();
 					// Give the copy its own line and fill properties.
 					if(obj.LineProps != null)
-						cpy.LineProps = new Brivelin.CyGUI.Drawing.LineProperties(obj.LineProps);
+						cpy.LineProps = new Torvolio.CyGUI.Drawing.LineProperties(obj.LineProps);
 					if(obj.FillProps != null)
-						cpy.FillProps = new Brivelin.CyGUI.Drawing.FillProperties(obj.FillProps);
+						cpy.FillProps = new Torvolio.CyGUI.Drawing.FillProperties(obj.FillProps);
 					this.v2DObjects.Add(cpy);
 				}
 			}

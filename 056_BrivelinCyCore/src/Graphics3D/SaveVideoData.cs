@@ -1,13 +1,13 @@
-namespace Brivelin.CyCore.Graphics3D
+namespace Torvolio.CyCore.Graphics3D
 {
     using System;
     using System.Runtime.Serialization;
 
-    using Brivelin.PrilaZo;
-	using Brivelin.PrilaZo.Attributes;
-	using Brivelin.PrilaZo.Configuration;
+    using Torvolio.PrilaZo;
+	using Torvolio.PrilaZo.Attributes;
+	using Torvolio.PrilaZo.Configuration;
     
-	using Brivelin.CyGUI.Base;
+	using Torvolio.CyGUI.Base;
 	
 	
 	/// <summary>

@@ -5,7 +5,7 @@ using System.Drawing.Drawing2D;
 using System.Text;
 using System.Windows.Forms;
 
-namespace Brivelin.CyCore.Licensing {
+namespace Torvolio.CyCore.Licensing {
 	/// <summary>
 	/// List box to show licensing information and whether to use these components.
 	/// </summary>

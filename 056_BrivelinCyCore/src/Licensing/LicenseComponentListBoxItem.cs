@@ -2,7 +2,7 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 
-namespace Brivelin.CyCore.Licensing {
+namespace Torvolio.CyCore.Licensing {
 	/// <summary>
 	/// Item for license component listbox.
 	/// </summary>
@@ -23,7 +23,7 @@ namespace Brivelin.CyCore.Licensing {
 		/// <param name="data">Provides plug-in data.</param>
 		public LicenseComponentListBoxItem (PlugIn.PlugInData data) {
 			if(data == null)
-				throw new CyUtil.BaseArgumentNullException(A.PP.L(125085));
+				throw new Torvolio.PrilaZo.BaseArgumentNullException(A.PP.L(125085));
 			
 			// Both constructors load a fresh bitmap per item, so each item owns its image and
 			// disposes it.

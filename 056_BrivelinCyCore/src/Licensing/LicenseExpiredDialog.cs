@@ -5,14 +5,14 @@ using System.Reflection;
 using System.Text;
 using System.Windows.Forms;
 
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyCore.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Win32;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Win32;
 
-namespace Brivelin.CyCore.Licensing
+namespace Torvolio.CyCore.Licensing
 {
     /// <summary>
     /// Dialog that shows the expired components
@@ -45,7 +45,7 @@ namespace Brivelin.CyCore.Licensing
         /// <summary>
         /// Initializes a new instance of the <see cref="LicenseExpiredDialog" /> class.
         /// </summary>
-        public LicenseExpiredDialog() : base(DialogCreateFlags.OpenBrowserWithLink)
+        public LicenseExpiredDialog() : base(DialogCreateFlags.None)
         {
             InitializeComponent();
 
@@ -297,4 +297,4 @@ namespace Brivelin.CyCore.Licensing
 
         #endregion Helper
     }
-}// namespace Brivelin.CyCore.Licensing
+}// namespace Torvolio.CyCore.Licensing

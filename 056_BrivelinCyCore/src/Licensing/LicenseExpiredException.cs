@@ -1,7 +1,7 @@
 using System;
 using System.Reflection;
 
-namespace Brivelin.CyCore.Licensing {
+namespace Torvolio.CyCore.Licensing {
 	/// <summary>
 	/// Class for expired licenses exceptions.
     /// <para>
@@ -9,7 +9,7 @@ namespace Brivelin.CyCore.Licensing {
     /// </para>
 	/// </summary>
 	/// <seealso cref="CyUtil.BaseException" />
-	public class LicenseExpiredException : Brivelin.PrilaZo.BaseException {
+	public class LicenseExpiredException : Torvolio.PrilaZo.BaseException {
 
 		/// <summary>
 		/// GetCallingAssembly is taken in each public constructor, so the recorded source is the
@@ -32,7 +32,7 @@ namespace Brivelin.CyCore.Licensing {
 		:base(message, inner) {
 			this.Initialize(sourceAssembly);
 			if(logException)
-				Brivelin.PrilaZo.Logging.Log(null, this.Message, CyUtil.LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log(null, this.Message, Torvolio.PrilaZo.LoggingType.Error);
 			}
 		}
 	}

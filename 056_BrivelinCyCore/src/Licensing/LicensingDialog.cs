@@ -5,10 +5,10 @@ using System.IO;
 using System.Text;
 using System.Windows.Forms;
 using System.Xml;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo.Win32;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo.Win32;
 
-namespace Brivelin.CyCore.Licensing {
+namespace Torvolio.CyCore.Licensing {
 	/// <summary>
 	/// UI dialog for showing licensing data.
 	/// </summary>
@@ -24,19 +24,19 @@ namespace Brivelin.CyCore.Licensing {
 		/// Custom Constructor.
 		/// </summary>
 		public LicensingDialog()
-		: base(DialogCreateFlags.Licensing) {
+		: base(DialogCreateFlags.None) {
 			InitializeComponent();
 
-			if(Brivelin.PrilaZo.Win32.SevLockApi.WithLicencePBS)
+			if(Torvolio.PrilaZo.Win32.SevLockApi.WithLicencePBS)
 				myLicenceButton.Text = A.PP.L(126672) + myLicenceButton.Text;
 
 			// The licence button appears with either licence kind, while the fingerprint button
 			// works only for the VW kind.
-			bool isVisible = Brivelin.PrilaZo.Win32.SevLockApi.WithLicenceVW || Brivelin.PrilaZo.Win32.SevLockApi.WithLicencePBS;
+			bool isVisible = Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVW || Torvolio.PrilaZo.Win32.SevLockApi.WithLicencePBS;
 			myLicenceButton.Visible = isVisible;
 			myLicenceButton.Enabled = isVisible;
 
-			myFingerPrintButton.Enabled = Brivelin.PrilaZo.Win32.SevLockApi.WithLicenceVW;
+			myFingerPrintButton.Enabled = Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVW;
 
 			this.initiallyFocusedControl = myLicenseComponentListBox;
 			}
@@ -83,7 +83,7 @@ namespace Brivelin.CyCore.Licensing {
 			try
 			{
 
-				if (Brivelin.PrilaZo.Win32.SevLockApi.WithLicencePBS)
+				if (Torvolio.PrilaZo.Win32.SevLockApi.WithLicencePBS)
 
 				{
 					string strErrorDescription = string.Empty;
@@ -97,9 +97,9 @@ namespace Brivelin.CyCore.Licensing {
 						int result = 0;
 						try
 						{
-							string brivelin = Brivelin.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126343));
-							string fileDirectory = Brivelin.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126392));
-							string fileName = Brivelin.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126417));
+							string brivelin = Torvolio.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126343));
+							string fileDirectory = Torvolio.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126392));
+							string fileName = Torvolio.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126417));
 							string fileOutputPath = System.IO.Path.Combine(System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), brivelin),fileDirectory);
 							if (!System.IO.Directory.Exists(fileOutputPath))
 							{
@@ -182,8 +182,8 @@ namespace Brivelin.CyCore.Licensing {
 						int result = 0;
 						try
 						{
-							string brivelin = Brivelin.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126343));
-							string fileDirectory = Brivelin.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126523));
+							string brivelin = Torvolio.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126343));
+							string fileDirectory = Torvolio.PrilaZo.IO.CryptoHelper.DecryptString(A.PP.L(126523));
 							string fileName = System.IO.Path.Combine(System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), brivelin), fileDirectory);
 							if (!System.IO.Directory.Exists(fileName))
 							{
@@ -202,7 +202,7 @@ namespace Brivelin.CyCore.Licensing {
 							// special VW error code.
 							if (!SevLockHelper.IsDongleExist)
 							{
-								result = Brivelin.PrilaZo.Win32.SevLockHelper.SpecialVWLicenceErrorCode;
+								result = Torvolio.PrilaZo.Win32.SevLockHelper.SpecialVWLicenceErrorCode;
 							}
 							if (result == 0)
 							{
@@ -232,7 +232,7 @@ namespace Brivelin.CyCore.Licensing {
 			{
 				// Only the stack trace is logged; the user gets no message for errors that reach
 				// this handler.
-				Brivelin.PrilaZo.Logging.Log(this, ex.StackTrace, CyUtil.LoggingType.Fatal);
+				Torvolio.PrilaZo.Logging.Log(this, ex.StackTrace, Torvolio.PrilaZo.LoggingType.Fatal);
 			}
 		}
 
@@ -247,7 +247,7 @@ namespace Brivelin.CyCore.Licensing {
 				myLicenceButton.Visible = true;
 				}
 				catch(Exception ex){
-					Brivelin.PrilaZo.Logging.Log(this, ex.StackTrace, CyUtil.LoggingType.Fatal);
+					Torvolio.PrilaZo.Logging.Log(this, ex.StackTrace, Torvolio.PrilaZo.LoggingType.Fatal);
 					}
 			}
 		
@@ -264,7 +264,7 @@ namespace Brivelin.CyCore.Licensing {
 			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(LicensingDialog));
 			this.myLicenceButton = new System.Windows.Forms.Button();
 			this.myFingerPrintButton = new System.Windows.Forms.Button();
-			this.myLicenseComponentListBox = new Brivelin.CyCore.Licensing.LicenseComponentListBox();
+			this.myLicenseComponentListBox = new Torvolio.CyCore.Licensing.LicenseComponentListBox();
 			this.SuspendLayout();
 			// 
 			// myLicenceButton

@@ -2,10 +2,10 @@ using System;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo.Win32;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo.Win32;
 
-namespace Brivelin.CyCore.Licensing
+namespace Torvolio.CyCore.Licensing
 {
     /// <summary>
     /// Dialog box to send the machine fingerprint via mail
@@ -174,4 +174,4 @@ namespace Brivelin.CyCore.Licensing
         #endregion Windows Form Designer generated code
         #endregion Helper
     }
-}// namespace Brivelin.CyCore.Licensing
+}// namespace Torvolio.CyCore.Licensing

@@ -3,12 +3,12 @@ using System.ComponentModel;
 using System.Diagnostics;
 using System.IO;
 using System.Windows.Forms;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Win32;
-using Brivelin.PrilaZo.IO;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Win32;
+using Torvolio.PrilaZo.IO;
 
-namespace Brivelin.CyCore.Licensing
+namespace Torvolio.CyCore.Licensing
 {
     /// <summary>
     /// Dialog that shows the trial state and lets the user buy or register a license
@@ -49,7 +49,7 @@ namespace Brivelin.CyCore.Licensing
         /// Initializes a new instance of the <see cref="TrialLicenseDialog" /> class.
         /// </summary>
         public TrialLicenseDialog()
-            : base(DialogCreateFlags.OpenBrowserWithLink)
+            : base(DialogCreateFlags.None)
         {
             InitializeComponent();
 
@@ -369,4 +369,4 @@ namespace Brivelin.CyCore.Licensing
         #endregion Windows Form Designer generated code
         #endregion Helper
     }
-}// namespace Brivelin.CyCore.Licensing
+}// namespace Torvolio.CyCore.Licensing

@@ -4,25 +4,25 @@ using System.Drawing;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Dragging;
-using Brivelin.CyCore.Text;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.UndoRedo;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Dragging;
+using Torvolio.CyCore.Text;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
 
-namespace Brivelin.CyCore.Measurement
+namespace Torvolio.CyCore.Measurement
 {
 	/// <summary>
 	/// Defines the primitive measurement for Brivelin Concept
@@ -278,8 +278,8 @@ namespace Brivelin.CyCore.Measurement
 			}
 			catch (Exception ex)
 			{
-				CyUtil.Logging.Log(this, "Deserialization of CMeasure.points failed!", ex, 
-					CyUtil.LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log(this, "Deserialization of CMeasure.points failed!", ex, 
+					Torvolio.PrilaZo.LoggingType.Error);
 				this.points = new Vector3List();
 			}
 		}
@@ -1089,7 +1089,7 @@ namespace Brivelin.CyCore.Measurement
 					return VAlignment.Bottom;
 				}
 			}
-			return VAlignment.Default;
+			return VAlignment.Top;
 		}
 		#endregion
 
@@ -1370,7 +1370,7 @@ namespace Brivelin.CyCore.Measurement
 			}
 			catch (Exception ex)
 			{
-				CyUtil.Logging.Log(null, ex.StackTrace, CyUtil.LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, Torvolio.PrilaZo.LoggingType.Error);
 			}
 		}
 
@@ -1625,7 +1625,7 @@ namespace Brivelin.CyCore.Measurement
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, "Error", ex.ToString(), CyUtil.LoggingType.Error);
+				Logging.Log(this, "Error", ex.ToString(), Torvolio.PrilaZo.LoggingType.Error);
 				poly = new Poly2(lines2.GetBBox());
 			}
 
@@ -1769,8 +1769,6 @@ namespace Brivelin.CyCore.Measurement
 
 			((Control)args.PageDialog).Text = ResourceHelper.GetString("DataDialogObjectTypeName");
 			var pagesToBeHidden = AddDialogPages(args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.OkButtonClicked |
-				PageEventHandlingType.ApplyButtonClicked;
 			return pagesToBeHidden;
 		}
 		#endregion

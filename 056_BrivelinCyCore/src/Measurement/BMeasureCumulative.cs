@@ -1,17 +1,17 @@
 using System;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Text;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Text;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyGUI.Drawing;
 
-namespace Brivelin.CyCore.Measurement
+namespace Torvolio.CyCore.Measurement
 {
 	/// <summary>
 	/// Cumulative dimension: each label shows the running distance along the line from
@@ -160,8 +160,8 @@ namespace Brivelin.CyCore.Measurement
 					Poly2 poly = new Poly2();
 					poly.Points.Add(vector11.AddedToPoint(0.05, vector4));
 					poly.Points.Add(vector11.AddedToPoint(0.05, vector5));
-					poly.Points.Add(poly.Points[1].AddedToPoint(base.distanceToText, vector3));
-					poly.Points.Add(poly.Points[0].AddedToPoint(base.distanceToText, vector3));
+					poly.Points.Add(poly.Points[1].AddedToPoint(BMeasure.distanceToText, vector3));
+					poly.Points.Add(poly.Points[0].AddedToPoint(BMeasure.distanceToText, vector3));
 					poly.Closed = true;
 					viewMan.InsertPoly2(this, poly, LineProperties.Default, BMeasure.fillProps, V2DObjectBehaviorFlags.DrawSelectedOnly);
 					// Moves the point out to the dimension line, on the same side as the main
@@ -311,9 +311,9 @@ namespace Brivelin.CyCore.Measurement
 		{
 			return VAlignment.Bottom;
 		}
-		public Brivelin.CyCore.V2D.V2DTextModifier GetAutoModifier(int childTextIndex)
+		public Torvolio.CyCore.V2D.V2DTextModifier GetAutoModifier(int childTextIndex)
 		{
-			Brivelin.CyCore.V2D.V2DTextModifier result = null;
+			Torvolio.CyCore.V2D.V2DTextModifier result = null;
 			if (labelModifiers != null)
 			{
 				if (labelModifiers.Length > childTextIndex)
@@ -435,7 +435,7 @@ namespace Brivelin.CyCore.Measurement
 			{
 				while (enumerator.MoveNext())
 				{
-					BaseObject baseObject = enumerator.Current;
+					BaseObject baseObject = (BaseObject)enumerator.Current;
 					if (baseObject.Foil == viewMap2D.ActiveFoil && baseObject is IMeasureIntersectionLinesProvider)
 					{
 						Vector3List vector3List2 = new Vector3List();
@@ -509,7 +509,7 @@ namespace Brivelin.CyCore.Measurement
 			{
 				while (enumerator.MoveNext())
 				{
-					BaseObject baseObject = enumerator.Current;
+					BaseObject baseObject = (BaseObject)enumerator.Current;
 					if (!IsAlreadyReferenced(baseObject))
 					{
 						AddReferenceTo(baseObject);

@@ -1,4 +1,4 @@
-namespace Brivelin.CyCore.Measurement
+namespace Torvolio.CyCore.Measurement
 {
     /// <summary>
     /// Pairs an object with one of its anchor point indices. The object can be replaced later, but

@@ -1,9 +1,9 @@
 using System;
 using System.Runtime.Serialization;
 
-using Brivelin.CyCore.Text;
+using Torvolio.CyCore.Text;
 
-namespace Brivelin.CyCore.Measurement
+namespace Torvolio.CyCore.Measurement
 {
 	/// <summary>
 	/// Adds no state of its own, and serializes exactly as the base properties.

@@ -1,26 +1,26 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.UndoRedo;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu;
-using Brivelin.CyCore;
-using Brivelin.CyCore.V2D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu;
+using Torvolio.CyCore;
+using Torvolio.CyCore.V2D;
 
-namespace Brivelin.CyCore.Measurement
+namespace Torvolio.CyCore.Measurement
 {
 	/// <summary>
 	/// Measure tool
 	/// </summary>
 	public class MeasureTool : 
-		Brivelin.CyCore.Tools.ToolNPoints                            // builds on a multi-point tool
+		Torvolio.CyCore.Tools.ToolNPoints                            // builds on a multi-point tool
 	{
 		private int                   steps                        = 0;
 		private int                   nSteps                       = 2;
@@ -41,7 +41,7 @@ namespace Brivelin.CyCore.Measurement
 			Document doc, 
 			BFoil foil,
 			string undoText,
-			Brivelin.CyCore.Cursors.Cursor cursor,
+			Torvolio.CyCore.Cursors.Cursor cursor,
 			int nPoints,
             MeasureType measureType) 
         : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, nPoints)
@@ -74,11 +74,11 @@ namespace Brivelin.CyCore.Measurement
 
 
 
-		public override Brivelin.CyCore.Collections.BasePropertiesCollList Properties
+		public override Torvolio.CyCore.Collections.BasePropertiesCollList Properties
 		{
 			get
 			{
-				Brivelin.CyCore.Collections.BasePropertiesCollList lst = new BasePropertiesCollList();
+				Torvolio.CyCore.Collections.BasePropertiesCollList lst = new BasePropertiesCollList();
 				int idx =lst.Add(props);
 				return lst;
 			}
@@ -867,7 +867,7 @@ namespace Brivelin.CyCore.Measurement
                     helper = new BMeasure(document, startViewMap.View, true, Points, distance, left, type, props);
                 else
                     helper = new BMeasure(document, startViewMap.View, true, Points[0], Points[1], distance, left, type, props);
-                helper.objectFoil = viewMap.ActiveFoil;
+                helper.Foil = viewMap.ActiveFoil;
             }
 			catch (Exception ex)
 			{

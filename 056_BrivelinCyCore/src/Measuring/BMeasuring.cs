@@ -1,12 +1,12 @@
-namespace Brivelin.CyCore.Measuring
+namespace Torvolio.CyCore.Measuring
 {
-	using Brivelin.CyCore;
-	using Brivelin.CyCore.Text;
-	using Brivelin.CyCore.V2D;
-	using Brivelin.CyGUI;
-	using Brivelin.PrilaZo;
-	using Brivelin.CyMath;
-	using Geo2D = Brivelin.CyMath.Geo2D;
+	using Torvolio.CyCore;
+	using Torvolio.CyCore.Text;
+	using Torvolio.CyCore.V2D;
+	using Torvolio.CyGUI;
+	using Torvolio.PrilaZo;
+	using Torvolio.CyMath;
+	using Geo2D = Torvolio.CyMath.Geo2D;
 
 	/// <summary>
 	/// The BMeasuring class.
@@ -17,6 +17,7 @@ namespace Brivelin.CyCore.Measuring
 		
 		private readonly Vector3 start;									// start handle point of measurement
 		private readonly Vector3 end;									// end handle point of measurement
+		private readonly Torvolio.CyMath.Geo3D.Poly3 poly;				// measured polygon (Polygon) or arms (Angle); null for two points
 
 		public BMeasuring(Document doc, bool viewSpecific, Vector3 sp, Vector3 ep,
 			MeasuringType measuringType, MeasuringProperties properties) : base(doc)
@@ -33,6 +34,17 @@ namespace Brivelin.CyCore.Measuring
 			
 			this.objectViewSpecific = viewSpecific;
 			this.DrawingPriority = 20;
+		} // constructor
+
+		/// <summary>
+		/// A measuring of a polygon (its length, and its area when closed) or of an angle (the
+		/// points: end of the first arm, vertex, end of the second arm).
+		/// </summary>
+		public BMeasuring(Document doc, bool viewSpecific, Torvolio.CyMath.Geo3D.Poly3 poly,
+			MeasuringType measuringType, MeasuringProperties properties)
+			: this(doc, viewSpecific, new Vector3(poly.Points[0]), new Vector3(poly.Points[poly.Points.Count - 1]), measuringType, properties)
+		{
+			this.poly = (Torvolio.CyMath.Geo3D.Poly3)poly.Clone();
 		} // constructor
 
 		/// <summary>
@@ -79,6 +91,12 @@ namespace Brivelin.CyCore.Measuring
 			if ((viewMan.PrefersViewSpecific && !IsViewSpecific) ||
 				(!viewMan.PrefersViewSpecific && IsViewSpecific))
 				return;
+
+			if (this.poly != null)
+			{
+				InsertPolyRep(viewMan);
+				return;
+			}
 
 			viewMan.InsertLineSegment(this,
 				this.start, this.end, Props.LineProps,
@@ -131,7 +149,7 @@ namespace Brivelin.CyCore.Measuring
 			}
 			else
 			{
-				textProps1.Text = string.Format(Lang.PP.L(16748), d, Lang.PP.L(16769));
+				textProps1.Text = string.Format(A.PP.L(16748), d, A.PP.L(16769));
 			}
 			textProps1.Angle = endv2.Subtracted(startv2).Angle;
 			System.Windows.Forms.Form f = Application.ActiveView as System.Windows.Forms.Form;
@@ -170,7 +188,7 @@ namespace Brivelin.CyCore.Measuring
 			textPos1 = startv2.MidPoint(endv2);
 			// Uses the angle stored for the distance label, so both labels are aligned with the
 			// line.
-			textProps1.Text = string.Format(Lang.PP.L(16772), Util.RadiansToDegrees(textProps1.Angle), Lang.PP.L(16793));
+			textProps1.Text = string.Format(A.PP.L(16772), Util.RadiansToDegrees(textProps1.Angle), A.PP.L(16793));
 			width1 = 0.0;
 			height1 = 0.0;
 			if(V2DText.GetTextBoxDIN(g, textProps1.Font, textProps1.Text, ref width1, ref height1))
@@ -191,6 +209,77 @@ namespace Brivelin.CyCore.Measuring
 					V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 			}
 		} // Insert2DRep
+
+
+		/// <summary>
+		/// Draws the measured polygon or angle and writes its value: the length of the polygon
+		/// (and its area when it is closed) at its middle, the angle at the vertex.
+		/// </summary>
+		private void InsertPolyRep(ViewMan2D viewMan)
+		{
+			Geo2D.Poly2 poly2 = new Geo2D.Poly2();
+			foreach (Vector3 point in this.poly.Points)
+			{
+				poly2.Points.Add(new Vector2(viewMan.WCtoViewManC(point)));
+			}
+			poly2.Closed = this.poly.Closed && this.measuringType == MeasuringType.Polygon;
+
+			int segmentCount = poly2.Closed ? poly2.Points.Count : poly2.Points.Count - 1;
+			for (int i = 0; i < segmentCount; i++)
+			{
+				Vector2 a = poly2.Points[i];
+				Vector2 b = poly2.Points[(i + 1) % poly2.Points.Count];
+				viewMan.InsertLineSegment(this, viewMan.ViewManCtoWC(new Vector3(a)), viewMan.ViewManCtoWC(new Vector3(b)),
+					Props.LineProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+			}
+
+			Unit lengthUnit = Application.Settings.Unit.Units[1];
+			string text;
+			Vector2 textPosition;
+			if (this.measuringType == MeasuringType.Angle && poly2.Points.Count >= 3)
+			{
+				Vector2 vertex = poly2.Points[1];
+				Vector2 arm1 = poly2.Points[0].SubtractNormalized(vertex);
+				Vector2 arm2 = poly2.Points[2].SubtractNormalized(vertex);
+				double angle = System.Math.Abs(System.Math.Atan2(arm1.x * arm2.y - arm1.y * arm2.x, arm1 * arm2));
+				text = string.Format("{0:F1}\u00B0", Util.RadiansToDegrees(angle));
+				Vector2 bisector = arm1 + arm2;
+				double armLength = System.Math.Min(vertex.GetDistanceTo(poly2.Points[0]), vertex.GetDistanceTo(poly2.Points[2]));
+				textPosition = bisector.Length > Util.Epsilon ?
+					vertex.AddedToPoint(0.5 * armLength, bisector.SubtractNormalized(new Vector2())) : new Vector2(vertex);
+			}
+			else
+			{
+				double length = poly2.Length;
+				text = lengthUnit != null ? lengthUnit.FormatValue(length, true) : length.ToString("F2");
+				if (poly2.Closed && poly2.Points.Count >= 3)
+				{
+					double area = System.Math.Abs(poly2.Area);
+					string token = lengthUnit != null && lengthUnit.PresentationDescription != null ?
+						lengthUnit.PresentationDescription.Token : string.Empty;
+					double factor = lengthUnit != null ? lengthUnit.GetPresentationValue(1.0) : 1.0;
+					text += "\n" + (area * factor * factor).ToString("F2") + " " + token + "\u00B2";
+				}
+				textPosition = poly2.Closed ? poly2.GetCenter() : poly2.Points[segmentCount / 2].MidPoint(poly2.Points[segmentCount / 2 + 1]);
+			}
+
+			TextProperties textProps = new TextProperties(typeof(BMeasuring), 0);
+			textProps.Text = text;
+			textProps.TextData.HAlign = CyGUI.Drawing.HAlignment.Center;
+			textProps.TextData.VAlign = CyGUI.Drawing.VAlignment.Center;
+			IView view = viewMan.Count > 0 ? viewMan[0].View : null;
+			double worldHeight = 0.0;
+			double worldWidth = 0.0;
+			if (!textProps.UpdateWorldDimensions(view, ref worldHeight, ref worldWidth))
+				return;
+			if (!textProps.TextData.Scaled)
+			{
+				worldHeight *= viewMan.Scale;
+				worldWidth *= viewMan.Scale;
+			}
+			viewMan.InsertText(this, viewMan.ViewManCtoWC(new Vector3(textPosition)), textProps, worldHeight, worldWidth,
+				V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable, this.DrawingPriority);
+		} // InsertPolyRep
 
 
 		public override void Insert3DRep(ViewMan3D viewMan)

@@ -2,21 +2,20 @@ using System;
 using System.Text;
 using System.Windows.Forms;
 
-using Brivelin.CyGUI;
+using Torvolio.CyGUI;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.CommandsOld;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Resources;
-using Brivelin.PrilaZo.Commands;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Resources;
 
 
-namespace Brivelin.CyCore.Measuring {
+namespace Torvolio.CyCore.Measuring {
     // --------------------- MeasuringToolPolygon ---------------------
     public class MeasuringToolPolygon : ToolPolygon {
 
@@ -109,7 +108,7 @@ namespace Brivelin.CyCore.Measuring {
         // --- onmousedown ---
         public override Result OnMouseDown(object sender, MouseEventArgs e, IViewMapGeo viewMap) {
             // first one sets viewmap
-            if (this.Count == 0) {
+            if (this.Poly.Points.Count == 0) {
 				// gets viewmap out of undermouse position
                 IViewMap startViewMap = Application.ActiveViewMap;
                 // The first click fixes the view. Later drawing and measuring objects are tied to

@@ -1,19 +1,19 @@
-namespace Brivelin.CyCore.Measuring
+namespace Torvolio.CyCore.Measuring
 {
 	using System;
 	using System.Drawing;
 	using System.Drawing.Drawing2D;
-	using Brivelin.CyGUI;
-	using V2D = Brivelin.CyCore.V2D;
-	using CyMath = Brivelin.CyMath;
-	using Geo2D = Brivelin.CyMath.Geo2D;
-	using Brivelin.CyCore.Cursors;
-	using Brivelin.CyCore.Text;
-	using Brivelin.CyCore.Tools;
-	using Brivelin.PrilaZo;
+	using Torvolio.CyGUI;
+	using V2D = Torvolio.CyCore.V2D;
+	using CyMath = Torvolio.CyMath;
+	using Geo2D = Torvolio.CyMath.Geo2D;
+	using Torvolio.CyCore.Cursors;
+	using Torvolio.CyCore.Text;
+	using Torvolio.CyCore.Tools;
+	using Torvolio.PrilaZo;
 
 	///	<summary>	Cursor for measuring distances and angles.	</summary>
-	public class CursorMeasuring : Brivelin.CyCore.Cursors.Cursor
+	public class CursorMeasuring : Torvolio.CyCore.Cursors.Cursor
 	{
 		#region Fields
 
@@ -27,7 +27,7 @@ namespace Brivelin.CyCore.Measuring
 		///	<param name="tool">	Reference to tool. </param>
 		public CursorMeasuring(Tool tool) : base(tool)
 		{
-			this.coordinatesFont = new Font(Lang.PP.L(12585), 10.0f);
+			this.coordinatesFont = new Font(A.PP.L(12585), 10.0f);
 		}
 		#endregion
 
@@ -192,7 +192,7 @@ namespace Brivelin.CyCore.Measuring
 				// The distance label uses the world distance, while arrow sizes use the view
 				// distance.
 				double measuredDistance = fpi.GetDistanceTo(dpi);
-				string distanceString = string.Format(Lang.PP.L(16748), measuredDistance, Lang.PP.L(16769));
+				string distanceString = string.Format(A.PP.L(16748), measuredDistance, A.PP.L(16769));
 
 				Unit lengthUnit = Application.Settings.Unit.Units[1];
 
@@ -222,7 +222,7 @@ namespace Brivelin.CyCore.Measuring
 				// The angle goes through the length unit's presentation conversion when one
 				// exists.
 				double angle = lengthUnit != null ? lengthUnit.GetPresentationValue(degrees) : degrees;
-				string angleString = string.Format(Lang.PP.L(16772), angle, Lang.PP.L(16793));
+				string angleString = string.Format(A.PP.L(16772), angle, A.PP.L(16793));
 
 				pDrawingMean = viewMap.ViewManCtoDC(mean);
 				measuringFormat.LineAlignment = StringAlignment.Near;

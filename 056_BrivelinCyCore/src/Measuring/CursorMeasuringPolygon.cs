@@ -2,16 +2,16 @@ using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Resources;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Resources;
 
-namespace Brivelin.CyCore.Measuring {
+namespace Torvolio.CyCore.Measuring {
     // ------------------------ CursorMeasuringPolygon ------------------------------
     public class CursorMeasuringPolygon : Cursor {
 
@@ -80,7 +80,7 @@ namespace Brivelin.CyCore.Measuring {
             }
 
             // last line
-            Line3 line3 = lines3D[lines3D.Count - 1];
+            Line3 line3 = (Line3)lines3D[lines3D.Count - 1];
 
             // calculate
             Vector2 vC = viewMap2D.DCtoViewManC(new Point(0, 0));
@@ -107,11 +107,11 @@ namespace Brivelin.CyCore.Measuring {
             graphics.FillPolygon(Brushes.Blue, new Point[] { P0, P1, P2 });
 
             // dots at the inner points
-            line3 = lines3D[0];
+            line3 = (Line3)lines3D[0];
             // Every line except the last gets a dot at its end point. That puts dots on the inner
             // vertices only, not on the cursor end.
             for (int count = 0; count < lines3D.Count - 1; count++) {
-                Line3 l3 = lines3D[count];
+                Line3 l3 = (Line3)lines3D[count];
                 Vector2 v2 = viewMap2D.hm(l3.p2);
                 // Shifts by 4 px so the 8x8 ellipse is centred on the vertex.
                 Point p = viewMap2D.ViewManCtoDC(v2) - new Size(4, 4);
@@ -142,7 +142,7 @@ namespace Brivelin.CyCore.Measuring {
             int offsetY = (int)graphics.Transform.OffsetY;
 
             // measurement text at the last line
-            Line3 last = lines3D[lines3D.Count - 1];
+            Line3 last = (Line3)lines3D[lines3D.Count - 1];
             Vector2 P1v2 = viewMap2D.hm(last.p1);
             Vector2 P2v2 = viewMap2D.hm(last.p2);
             Vector2 mid = P1v2.MidPoint(P2v2);

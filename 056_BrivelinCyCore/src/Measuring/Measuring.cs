@@ -1,7 +1,7 @@
-namespace Brivelin.CyCore.Measuring
+namespace Torvolio.CyCore.Measuring
 {
-	using Brivelin.CyCore.Tools;
-	using Brivelin.PrilaZo;
+	using Torvolio.CyCore.Tools;
+	using Torvolio.PrilaZo;
 
 	/// <summary>
 	/// The Measuring class.
@@ -10,6 +10,40 @@ namespace Brivelin.CyCore.Measuring
 	{
 		public Measuring()
 		{
+		}
+
+		/// <summary>
+		/// Takes the measuring results shown in the view map (the measuring objects on its view foil
+		/// and on the foil) out of the document, without an undo entry.
+		/// </summary>
+		public static void RemoveExistingMeasuring(Document document, IViewMap viewMap, BFoil foil)
+		{
+			if (document == null)
+			{
+				return;
+			}
+
+			Collections.BaseObjectCollList measurings = new Collections.BaseObjectCollList();
+			foreach (BFoil source in new BFoil[] { viewMap != null ? viewMap.ViewFoil : null, foil })
+			{
+				if (source == null)
+				{
+					continue;
+				}
+
+				foreach (IBaseObject baseObject in source.BaseObjectList)
+				{
+					if (baseObject is BMeasuring && !measurings.Contains(baseObject))
+					{
+						measurings.Add(baseObject);
+					}
+				}
+			}
+
+			foreach (IBaseObject measuring in measurings)
+			{
+				document.Remove((BaseObject)measuring, Document.UndoMode.None);
+			}
 		}
 
 		/// <summary>
@@ -26,7 +60,7 @@ namespace Brivelin.CyCore.Measuring
 				// Create the tool
 				MeasuringTool tool = new MeasuringTool(
 					activeView.Document, activeView.ActiveFoil,
-					ResourceHelper.GetString(Lang.PP.L(16796)),
+					ResourceHelper.GetString(A.PP.L(16796)),
 					null, Tool.ExclusiveMode.Exclusive, MeasuringType.Distance);
 
 				if (tool != null)
@@ -43,7 +77,7 @@ namespace Brivelin.CyCore.Measuring
 			{
 				MeasuringTool tool = new MeasuringTool(
 					activeView.Document, activeView.ActiveFoil,
-					ResourceHelper.GetString(Lang.PP.L(16796)),
+					ResourceHelper.GetString(A.PP.L(16796)),
 					null, Tool.ExclusiveMode.Exclusive, MeasuringType.LinePoint);
 
 				if (tool != null)

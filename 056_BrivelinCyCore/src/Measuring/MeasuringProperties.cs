@@ -1,11 +1,11 @@
-namespace Brivelin.CyCore.Measuring
+namespace Torvolio.CyCore.Measuring
 {
 	using System;
 	using System.Runtime.Serialization;
-	using Brivelin.CyGUI.Drawing;
-	using Brivelin.CyGUI.Base;
-	using Brivelin.PrilaZo.Configuration;
-	using Brivelin.PrilaZo;
+	using Torvolio.CyGUI.Drawing;
+	using Torvolio.CyGUI.Base;
+	using Torvolio.PrilaZo.Configuration;
+	using Torvolio.PrilaZo;
 
 	/// <summary>
 	/// Class for storing of properties used for measuring objects.
@@ -37,7 +37,7 @@ namespace Brivelin.CyCore.Measuring
 		public MeasuringProperties(MeasuringProperties source) : base(source)
 		{
 			if (source == null)
-				throw new BaseArgumentNullException(Lang.PP.L(9267), Lang.PP.L(17249));
+				throw new BaseArgumentNullException(A.PP.L(9267), A.PP.L(17249));
 
 			lineProps = new LineProperties();
 			fillProps = new FillProperties();
@@ -50,9 +50,9 @@ namespace Brivelin.CyCore.Measuring
 		protected MeasuringProperties(SerializationInfo info, StreamingContext context)
 			: base(info, context)
 		{
-			lineProps = (LineProperties)info.GetValue(Lang.PP.L(17069), typeof(LineProperties));
-			fillProps = (FillProperties)info.GetValue(Lang.PP.L(17213), typeof(FillProperties));
-			permanent = (bool)info.GetValue(Lang.PP.L(17230), typeof(bool));
+			lineProps = (LineProperties)info.GetValue(A.PP.L(17069), typeof(LineProperties));
+			fillProps = (FillProperties)info.GetValue(A.PP.L(17213), typeof(FillProperties));
+			permanent = (bool)info.GetValue(A.PP.L(17230), typeof(bool));
 		}
 
 
@@ -91,13 +91,13 @@ namespace Brivelin.CyCore.Measuring
 		public override void CopyValuesTo(CyDialogData destination)
 		{
 			if (destination == null)
-				throw new BaseArgumentNullException(Lang.PP.L(7726));
+				throw new BaseArgumentNullException(A.PP.L(7726));
 			if (destination == this)
 				return;
 
 			var other = destination as MeasuringProperties;
 			if (other == null)
-				throw new BaseArgumentException(Lang.PP.L(16821));
+				throw new BaseArgumentException(A.PP.L(16821));
 
 			other.LineProps = this.lineProps;
 			other.FillProps = this.fillProps;
@@ -122,8 +122,8 @@ namespace Brivelin.CyCore.Measuring
 
 			MeasuringPropertyPage q = new MeasuringPropertyPage();
 			q.SetDataReference(this);
-			q.TreeImage = ResourceHelper.LoadBitmap(Lang.PP.L(16944));
-			q.ListImage = ResourceHelper.LoadBitmap(Lang.PP.L(16997));
+			q.TreeImage = Torvolio.CyCore.ResourceHelper.LoadBitmap(A.PP.L(16944));
+			q.ListImage = Torvolio.CyCore.ResourceHelper.LoadBitmap(A.PP.L(16997));
 
 			// The page goes under the parent node when one is given, otherwise at the container's
 			// top level.
@@ -157,35 +157,35 @@ namespace Brivelin.CyCore.Measuring
 			{
 				success = true;
 
-				CyConfigOption co = category.Options[Lang.PP.L(17050)];
+				CyConfigOption co = category.Options[A.PP.L(17050)];
 				if (co != null)
 					lineProps.LineColor = co.Value != null ? (System.Drawing.Color)co.Value : System.Drawing.Color.Black;
 
-				co = category.Options[Lang.PP.L(17194)];
+				co = category.Options[A.PP.L(17194)];
 				if (co != null)
 					lineProps.LineStyle = co.Value != null ? (LineStyle)co.Value : LineStyle.Solid;
 
-				co = category.Options[Lang.PP.L(17088)];
+				co = category.Options[A.PP.L(17088)];
 				if (co != null)
-					lineProps.PenStyle = co.Value != null ? (PenStyle)co.Value : PenStyle.Single;
+					lineProps.PenStyle = co.Value != null ? (PenStyle)co.Value : PenStyle.Solid;
 
-				co = category.Options[Lang.PP.L(17105)];
+				co = category.Options[A.PP.L(17105)];
 				if (co != null)
 					lineProps.Width = co.Value != null ? (float)co.Value : 0.25f;
 
-				co = category.Options[Lang.PP.L(17116)];
+				co = category.Options[A.PP.L(17116)];
 				if (co != null)
-					fillProps.FillStyle = co.Value != null ? (FillStyle)co.Value : FillStyle.None;
+					fillProps.FillStyle = co.Value != null ? (FillStyle)co.Value : FillStyle.Empty;
 
-				co = category.Options[Lang.PP.L(17135)];
+				co = category.Options[A.PP.L(17135)];
 				if (co != null)
 					fillProps.FillColor = co.Value != null ? (System.Drawing.Color)co.Value : System.Drawing.Color.Black;
 
-				co = category.Options[Lang.PP.L(17154)];
+				co = category.Options[A.PP.L(17154)];
 				if (co != null)
 					fillProps.BackColor = co.Value != null ? (System.Drawing.Color)co.Value : System.Drawing.Color.White;
 
-				co = category.Options[Lang.PP.L(17173)];
+				co = category.Options[A.PP.L(17173)];
 				if (co != null)
 					fillProps.HatchStyle = co.Value != null ? (System.Drawing.Drawing2D.HatchStyle)co.Value : System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal;
 			}
@@ -208,50 +208,50 @@ namespace Brivelin.CyCore.Measuring
 			{
 				// The second index argument is true here, unlike in ReadDefaults; an option is
 				// only written if it already holds a value.
-				CyConfigOption co = category.Options[Lang.PP.L(17050), true];
+				CyConfigOption co = category.Options[A.PP.L(17050), true];
 				if (co != null)
 				{
 					if (co.Value != null)
 						co.Value = lineProps.LineColor;
 				}
-				co = category.Options[Lang.PP.L(17194), true];
+				co = category.Options[A.PP.L(17194), true];
 				if (co != null)
 				{
 					if (co.Value != null)
 						co.Value = lineProps.LineStyle;
 				}
-				co = category.Options[Lang.PP.L(17088), true];
+				co = category.Options[A.PP.L(17088), true];
 				if (co != null)
 				{
 					if (co.Value != null)
 						co.Value = lineProps.PenStyle;
 				}
-				co = category.Options[Lang.PP.L(17105), true];
+				co = category.Options[A.PP.L(17105), true];
 				if (co != null)
 				{
 					if (co.Value != null)
 						co.Value = lineProps.Width;
 				}
 
-				co = category.Options[Lang.PP.L(17116), true];
+				co = category.Options[A.PP.L(17116), true];
 				if (co != null)
 				{
 					if (co.Value != null)
 						co.Value = fillProps.FillStyle;
 				}
-				co = category.Options[Lang.PP.L(17135), true];
+				co = category.Options[A.PP.L(17135), true];
 				if (co != null)
 				{
 					if (co.Value != null)
 						co.Value = fillProps.FillColor;
 				}
-				co = category.Options[Lang.PP.L(17154), true];
+				co = category.Options[A.PP.L(17154), true];
 				if (co != null)
 				{
 					if (co.Value != null)
 						co.Value = fillProps.BackColor;
 				}
-				co = category.Options[Lang.PP.L(17173), true];
+				co = category.Options[A.PP.L(17173), true];
 				if (co != null)
 				{
 					if (co.Value != null)
@@ -279,9 +279,9 @@ namespace Brivelin.CyCore.Measuring
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			base.GetObjectData(info, context);
-			info.AddValue(Lang.PP.L(17069), this.lineProps);
-			info.AddValue(Lang.PP.L(17213), this.fillProps);
-			info.AddValue(Lang.PP.L(17230), this.permanent);
+			info.AddValue(A.PP.L(17069), this.lineProps);
+			info.AddValue(A.PP.L(17213), this.fillProps);
+			info.AddValue(A.PP.L(17230), this.permanent);
 		} // GetObjectData
 
 

@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CyCore.PlugIn
+namespace Torvolio.CyCore.PlugIn
 {
     #region BaseObjectMenuItemFlags Enum
     /// <summary>

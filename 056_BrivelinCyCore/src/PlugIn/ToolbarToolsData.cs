@@ -1,13 +1,12 @@
 using System.Windows.Forms;
 
-using Brivelin.CyGUI;
-
-using Brivelin.CyCore.CommandsOld;
-
-using Brivelin.CyPlugIn;
+using Torvolio.CyGUI;
 
 
-namespace Brivelin.CyCore.PlugIn {
+using Torvolio.CyPlugIn;
+
+
+namespace Torvolio.CyCore.PlugIn {
     /// <summary>
     /// Class for defining toolbar tools data, needed for building 
     /// application toolbars

@@ -1,12 +1,12 @@
-namespace Brivelin.CyCore.Printing
+namespace Torvolio.CyCore.Printing
 {
 	using System;
-	using Brivelin.CyGUI;
-	using Brivelin.CyMath;
-	using Brivelin.CyMath.Geo2D;
-	using Brivelin.CyCore.Cursors;
-	using Brivelin.CyCore.V2D;
-	using Brivelin.CyCore.Tools;
+	using Torvolio.CyGUI;
+	using Torvolio.CyMath;
+	using Torvolio.CyMath.Geo2D;
+	using Torvolio.CyCore.Cursors;
+	using Torvolio.CyCore.V2D;
+	using Torvolio.CyCore.Tools;
 
 	///	<summary>
 	///	Tool for printing an area of a 2D view.	</summary>
@@ -168,7 +168,7 @@ namespace Brivelin.CyCore.Printing
 		/// <summary>	Sets text of statusbar depending on context.	</summary>
 		public override void SetStatusbarText()
 		{
-			Application.StatusbarText = ResourceHelper.GetString(Lang.PP.L(16703));
+			Application.StatusbarText = ResourceHelper.GetString(A.PP.L(16703));
 		}
 		#endregion
 	} // class

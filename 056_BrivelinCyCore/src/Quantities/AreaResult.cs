@@ -1,13 +1,13 @@
 using System;
 using System.Text;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu;
 
-namespace Brivelin.CyCore.Quantities
+namespace Torvolio.CyCore.Quantities
 {
 	/// <summary>
 	/// Stores an area result.
@@ -165,19 +165,19 @@ namespace Brivelin.CyCore.Quantities
 			this.formulaString = "";
 			// Clones the global units so that forcing meters and degrees does not change the
 			// application-wide presentation.
-			Unit uLen = GlobalConfig.Units[(int)UnitFour.Length].Clone() as Unit;
+			Unit uLen = GlobalConfig.Units[(int)UnitType.Length].Clone() as Unit;
 			if (uLen == null)
 			{
 				return;
 			}
-			uLen.SetPresentationDescription((int)LengthPresentationUnit.Meter);
+			foreach (UnitDescription d in uLen.Descriptions) if (d.Name == "Meter") uLen.SetPresentationDescription(d.ID);
 
-			Unit uAng = GlobalConfig.Units[(int)UnitFour.Angle].Clone() as Unit;
+			Unit uAng = GlobalConfig.Units[(int)UnitType.Angle].Clone() as Unit;
 			if (uAng == null)
 			{
 				return;
 			}
-			uAng.SetPresentationDescription((int)AnglePresentationUnit.Degree);
+			foreach (UnitDescription d in uAng.Descriptions) if (d.Name == "Degree") uAng.SetPresentationDescription(d.ID);
 
 			StringBuilder builder = new StringBuilder();
 
@@ -440,19 +440,19 @@ namespace Brivelin.CyCore.Quantities
 			// Uses the global settings rather than the settings passed to createFormula, so both
 			// can differ when custom settings are used.
 			FormulaCreatorSettings settings = FormulaCreator.Settings;
-			Unit uLen = GlobalConfig.Units[(int)UnitFour.Length].Clone () as Unit;
+			Unit uLen = GlobalConfig.Units[(int)UnitType.Length].Clone () as Unit;
 			if (uLen == null)
 			{
 				return;
 			}
-			uLen.SetPresentationDescription((int)LengthPresentationUnit.Meter);
+			foreach (UnitDescription d in uLen.Descriptions) if (d.Name == "Meter") uLen.SetPresentationDescription(d.ID);
 
-			Unit uAng = GlobalConfig.Units[(int)UnitFour.Angle].Clone () as Unit;
+			Unit uAng = GlobalConfig.Units[(int)UnitType.Angle].Clone () as Unit;
 			if (uAng == null)
 			{
 				return;
 			}
-			uAng.SetPresentationDescription((int)AnglePresentationUnit.Degree);
+			foreach (UnitDescription d in uAng.Descriptions) if (d.Name == "Degree") uAng.SetPresentationDescription(d.ID);
 
 			if (dissection.Rectangles != null)
 			{

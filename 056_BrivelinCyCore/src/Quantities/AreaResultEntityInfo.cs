@@ -1,9 +1,9 @@
 using System.Security.Permissions;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 using System;
 using System.Runtime.Serialization;
 
-namespace Brivelin.CyCore.Quantities
+namespace Torvolio.CyCore.Quantities
 {
 	/// <summary>
 	/// Object informing about a result entity.

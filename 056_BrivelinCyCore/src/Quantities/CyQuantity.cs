@@ -4,25 +4,25 @@ using System;
 using System.Text;
 
 
-using Brivelin.PrilaZo;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyPlugIn;
-using Brivelin.CySolid;
-using Brivelin.CySolid.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyPlugIn;
+using Torvolio.CySolid;
+using Torvolio.CySolid.Collections;
 
 using Infragistics.Win;
 using Infragistics.Win.UltraWinTree;
 using Infragistics.Win.UltraWinEditors;
 using Infragistics.Win.UltraWinToolbars;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
 
 #endregion
 
-namespace Brivelin.CyCore.Quantities
+namespace Torvolio.CyCore.Quantities
 {
     //--------------------------------------------------------------
     //	LengthResult
@@ -90,7 +90,7 @@ namespace Brivelin.CyCore.Quantities
         /// all polygons is readable as one expression. An empty or null polygon list gives an empty
         /// formula.
         /// </summary>
-        internal void Make(FormulaCreatorSettings settings)
+        internal void createFormula(FormulaCreatorSettings settings)
         {
             if ((m_polygons == null) || (m_polygons.Count < 1))
             {
@@ -222,7 +222,7 @@ namespace Brivelin.CyCore.Quantities
         /// is inferred only from the face count: 4 faces as cone, 5 as pyramid, 6 as prism and 7 as
         /// triangular prism. Other counts add no term.
         /// </summary>
-        internal void Make(FormulaCreatorSettings settings)
+        internal void createFormula(FormulaCreatorSettings settings)
         {
             // Cleared first so every early return below leaves an empty formula rather than an old
             // one.

@@ -1,9 +1,9 @@
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CySolid;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CySolid;
 
-namespace Brivelin.CyCore.Quantities
+namespace Torvolio.CyCore.Quantities
 {
 	/// <summary>
 	/// Class to create formulas and intermediary results of volumetric bodies.

@@ -3,11 +3,11 @@ using System.Text;
 using System.Configuration;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.CyGUI.Base;
 
-namespace Brivelin.CyCore.Quantities
+namespace Torvolio.CyCore.Quantities
 {
 	/// <summary>
 	/// Settings data for formula creation.

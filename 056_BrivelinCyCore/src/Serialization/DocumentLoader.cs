@@ -2,23 +2,24 @@ using System;
 using System.IO;
 using System.Windows.Forms;
 using System.Collections;
+using System.ComponentModel;
 using System.Runtime.Serialization;
 using System.Collections.Generic;
 using System.Runtime.Serialization.Formatters.Binary;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.CyGUI;
-using Brivelin.CyCore.Collections;
-using Brivelin.PrilaZo.Globalization;
-using Brivelin.PrilaZo.Serialization;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.CyGUI;
+using Torvolio.CyCore.Collections;
+using Torvolio.PrilaZo.Globalization;
+using Torvolio.PrilaZo.Serialization;
 
-using Brivelin.CyVisu.Files;
-using Brivelin.CyVisu.Public;
+using Torvolio.CyVisu.Files;
+using Torvolio.CyVisu.Public;
 
-using DictionaryEntry = Brivelin.PrilaZo.Globalization.DictionaryEntry;
+using DictionaryEntry = Torvolio.PrilaZo.Globalization.DictionaryEntry;
 
-namespace Brivelin.CyCore.Serialization
+namespace Torvolio.CyCore.Serialization
 {
     /// <summary>
     /// Serializer class used to create or open CYP documents.
@@ -42,7 +43,7 @@ namespace Brivelin.CyCore.Serialization
         {
             this.supportedFileTypes = new FileTypeDescriptionList(1);
 
-            int i = this.supportedFileTypes.Add(new FileTypeDescription(ResourceHelper.GetString("Core.IO.DocFileType"), BrivelinFile.FileHeaderProduct));
+            int i = this.supportedFileTypes.Add(new FileTypeDescription(ResourceHelper.GetString("Core.IO.DocFileType"), TorvolioFile.FileHeaderProduct));
         }
         
         /// <summary>
@@ -75,7 +76,7 @@ namespace Brivelin.CyCore.Serialization
         /// <returns>document preview info object</returns>
        	public PreviewInfo CreatePreviewInfo(string file)
 		{
-			return BrivelinFile.CreatePreviewInfo(file, CyFileType.Document);
+			return TorvolioFile.CreatePreviewInfo(file, CyFileType.Document);
 		}
 
         /// <summary>
@@ -85,7 +86,7 @@ namespace Brivelin.CyCore.Serialization
         {
             get
             {
-                return BrivelinChunkIDs.CYG_CHUNK_ID_CYP_FILEHEAD;
+                return TorvolioChunkIDs.CYG_CHUNK_ID_CYP_FILEHEAD;
             }
         }
 
@@ -203,7 +204,7 @@ namespace Brivelin.CyCore.Serialization
                 childFoilIndex = 0;
                 childGroupEltsIndex = 0;
                 
-                using (BrivelinFile cygFile = new BrivelinFile())
+                using (TorvolioFile cygFile = new TorvolioFile())
                 {
                     // Copy the stream, because of header analysis and inserting items in chunks
                     if (cygFile.Read(inStream) == false)
@@ -233,7 +234,7 @@ namespace Brivelin.CyCore.Serialization
                         this.progressDlg.OverallText = string.Format(ResourceHelper.GetString("CyGUI.Progress.OverallText"), ResourceHelper.GetString("Core.IO.BrivelinDocFile"), counter, cygFile.Chunks.Count);
                         this.PollCancelAndThrow();
 
-                        if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_DOC)
+                        if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_DOC)
                         {
                             doc = LoadDocument(chunk, cygFile.Header);
 
@@ -257,7 +258,7 @@ namespace Brivelin.CyCore.Serialization
                                 }
                             }
                         }
-                        else if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_BFOIL)
+                        else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_BFOIL)
                         {
                             newFoil = this.LoadBFoil(chunk, doc);
                             if ((newFoil != null) && (doc != null))
@@ -271,7 +272,7 @@ namespace Brivelin.CyCore.Serialization
                                 throw new BaseNullReferenceException(ResourceHelper.GetString("Core.IO.FoilNullException"));
                             }
                         }
-                        else if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_BGROUP)
+                        else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_BGROUP)
                         {
                             newGroup = this.LoadBGroup(chunk, doc);
                             if ((newGroup != null) && (newFoil != null))
@@ -281,7 +282,7 @@ namespace Brivelin.CyCore.Serialization
                                 childGroupEltsIndex++;
                             }
                         }
-                        else if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_BASEOBJECT)
+                        else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_BASEOBJECT)
                         {
                             newObj = this.LoadBaseObject(chunk);
                             if ((newObj != null) && (newFoil != null))
@@ -319,13 +320,13 @@ namespace Brivelin.CyCore.Serialization
                                 }
                             }
                         }
-                        else if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_MATERIAL)
+                        else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_MATERIAL)
                         {
                             MI mi = new MI();
                             mi.m = CygFile.DecodeMaterialChunk(chunk, out mi.diffuseTextureGUID, out mi.ambientTextureGUID, out mi.normalMapTextureGUID, out mi.nameGUID, true);
                             int index = this.reconstructBuffer.Materials.Add(mi);
                         }
-                        else if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_TEXTURE)
+                        else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_TEXTURE)
                         {
                             ITexture tex = CygFile.DecodeTextureChunk(chunk);
 							if (tex != null)
@@ -333,9 +334,9 @@ namespace Brivelin.CyCore.Serialization
 								SceneManager.AddTexture(tex);
 							}
                         }
-                        else if (chunk.ChunkID == BrivelinChunkIDs.CYG_CHUNK_ID_STRINGS)
+                        else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_STRINGS)
                         {
-                            DictionaryEntryList strings = BrivelinFile.DecodeStringChunk(chunk);
+                            DictionaryEntryList strings = TorvolioFile.DecodeStringChunk(chunk);
 
                             if (this.reconstructBuffer.DictionaryEntries == null)
                             {
@@ -663,7 +664,7 @@ namespace Brivelin.CyCore.Serialization
         #endregion
 
         #region DecryptFunction
-        private Document LoadDocument(FileChunk fc, BrivelinHeader cygnHead)
+        private Document LoadDocument(FileChunk fc, TorvolioHeader cygnHead)
         {
             try
             {
@@ -678,7 +679,7 @@ namespace Brivelin.CyCore.Serialization
                 fc.Close();
                 if (doc != null)
                 {
-                    doc.CheckFileVersion(cygnHead.VersionHigh, cygnHead.VersionLow);
+                    doc.SetVersionNumber(cygnHead.VersionHigh, cygnHead.VersionLow);
                 }
                 return doc;
             }

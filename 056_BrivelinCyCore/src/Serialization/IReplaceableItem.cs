@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CyCore.Serialization
+namespace Torvolio.CyCore.Serialization
 {
     /// <summary>
     /// Describes an interface for objects which need to be replaced by an 

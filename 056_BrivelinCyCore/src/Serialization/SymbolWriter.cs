@@ -2,11 +2,11 @@ using System;
 using System.IO;
 using System.Drawing;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Serialization;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Serialization;
 
-namespace Brivelin.CyCore.Serialization
+namespace Torvolio.CyCore.Serialization
 {
 	/// <summary>
 	/// Writer for symbol files.
@@ -61,11 +61,11 @@ namespace Brivelin.CyCore.Serialization
 		/// <summary>
 		/// The currently used signature.
 		/// </summary>
-		public Brivelin.PrilaZo.IO.FourCC Signature
+		public Torvolio.PrilaZo.IO.FourCC Signature
 		{
 			// The file header signature marks the file as a symbol file; a reader expecting this
 			// chunk ID will not accept another signature.
-			get { return BrivelinChunkIDs.CYG_CHUNK_ID_CYS_FILEHEAD; }
+			get { return TorvolioChunkIDs.CYG_CHUNK_ID_CYS_FILEHEAD; }
 		}
 
 		#endregion ---- Public properties ------------------------------------------------
@@ -137,7 +137,7 @@ namespace Brivelin.CyCore.Serialization
 			{
 				// Any exception is logged and turned into false; callers never see the exception
 				// itself.
-				Logging.Log(this, Brivelin.CyCore.OptionLabels.SaveError, e.ToString(), LoggingType.Error);
+				Logging.Log(this, Torvolio.CyCore.OptionLabels.SaveError, e.ToString(), LoggingType.Error);
 				if (stream != null)
 				{
 					stream.Close();
@@ -164,7 +164,7 @@ namespace Brivelin.CyCore.Serialization
 			try
 			{
 				// create new file with header
-				using (BrivelinFile file = new BrivelinFile())
+				using (TorvolioFile file = new TorvolioFile())
 				{
 					// create the header chunk
 					file.Header.Signature = Signature;
@@ -206,7 +206,7 @@ namespace Brivelin.CyCore.Serialization
 						}
 						// A null preview chunk is skipped silently, so the symbol is still written
 						// without a preview.
-						chunk = BrivelinFile.CreatePreviewChunk(img, "");
+						chunk = TorvolioFile.CreatePreviewChunk(img, "");
 						if (chunk != null)
 						{
 							file.Chunks.Add(chunk);
@@ -221,7 +221,7 @@ namespace Brivelin.CyCore.Serialization
 			}
 			catch (Exception e)
 			{
-				Logging.Log(this, Brivelin.CyCore.OptionLabels.SaveError, e.ToString(), LoggingType.Error);
+				Logging.Log(this, Torvolio.CyCore.OptionLabels.SaveError, e.ToString(), LoggingType.Error);
 				return false;
 			}
 		}
@@ -256,7 +256,7 @@ namespace Brivelin.CyCore.Serialization
 			try
 			{
 				// create symbol chunk
-				chunk = new FileChunk(BrivelinChunkIDs.CYG_CHUNK_ID_SYMBOL);
+				chunk = new FileChunk(TorvolioChunkIDs.CYG_CHUNK_ID_SYMBOL);
 				BinaryWriter writer = chunk.OpenWrite();
 
 				// write symbol object to a memory stream
@@ -279,7 +279,7 @@ namespace Brivelin.CyCore.Serialization
 			catch (Exception e)
 			{
 				// The static method has no writer instance, so it logs with a null source.
-				Logging.Log(null, Brivelin.CyCore.OptionLabels.SaveSymbolGeneralErrMsg, 
+				Logging.Log(null, Torvolio.CyCore.OptionLabels.SaveSymbolGeneralErrMsg, 
 					e.ToString(), LoggingType.Error);
 				if (chunk != null)
 				{

@@ -1,13 +1,13 @@
 using System.Collections.Generic;
 
 
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
 
 
-namespace Brivelin.CyCore.Settings 
+namespace Torvolio.CyCore.Settings 
 {
 	/// <summary>
 	/// Provides Common Settings data
@@ -269,7 +269,7 @@ namespace Brivelin.CyCore.Settings
         #endregion
 
 		private List<UsedMaterialItem> usedMaterials = new List<UsedMaterialItem>();
-		private Brivelin.CyGUI.Drawing.CustomHatches.UsedCustomHatches usedCustomHatches = DrawUtil.UsedCustomHatches;
+		private Torvolio.CyGUI.Drawing.CustomHatches.UsedCustomHatches usedCustomHatches = DrawUtil.UsedCustomHatches;
 
         private bool showLineWidth;
         

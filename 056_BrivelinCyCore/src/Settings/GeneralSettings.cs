@@ -1,9 +1,9 @@
 using CS_NET_Hardlock_Matrix;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
 
-namespace Brivelin.CyCore.Settings 
+namespace Torvolio.CyCore.Settings 
 {
 	/// <summary>
 	/// Provides general settings data

@@ -1,20 +1,19 @@
 using System;
 using System.ComponentModel;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu.Rendering;
-using Brivelin.CyMath;
-using Brivelin.CyPlugIn.Application;
-using Brivelin.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu.Rendering;
+using Torvolio.CyMath;
+using Torvolio.CyGUI.Base;
 using System.Resources;
 using WinForms = System.Windows.Forms;
 using Drawing = System.Drawing;
 
-namespace Brivelin.CyCore.Settings
+namespace Torvolio.CyCore.Settings
 {
 	/// <summary>
 	/// Summary description for GeneralSettingsPage.
 	/// </summary>
-	public class GeneralSettingsPage : Brivelin.CyGUI.Base.CyUserDialogPage
+	public class GeneralSettingsPage : Torvolio.CyGUI.Base.CyUserDialogPage
 	{
 		private System.Windows.Forms.CheckBox checkBoxUseWindowsDialog;
 		private System.Windows.Forms.CheckBox checkBoxUseNetwork;
@@ -23,7 +22,7 @@ namespace Brivelin.CyCore.Settings
 		private System.Windows.Forms.Label labelNetworkLicenceLocation;
 		private System.Windows.Forms.Label labelMinutes;
 		private System.Windows.Forms.CheckBox checkBoxSaveBackup;
-		private Brivelin.CyGUI.Controls.NumericEditor numericUpDownSecondsInterval;
+		private Torvolio.CyGUI.Controls.NumericEditor numericUpDownSecondsInterval;
 		private System.ComponentModel.IContainer components;
 
 		public GeneralSettingsPage()
@@ -45,11 +44,11 @@ namespace Brivelin.CyCore.Settings
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if ( updatingDialogData )
-				return UpdateDialogDataResult.nothing;
+				return UpdateDialogDataResult.NoOperation;
 
 			GeneralSettings settings = Data as GeneralSettings;
 			if ( settings == null )
-				return UpdateDialogDataResult.unknownData;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			updatingDialogData = true;
 			
@@ -65,7 +64,7 @@ namespace Brivelin.CyCore.Settings
 				textBoxNetworkLicenceLocation.Text = settings.LicenceNetFilePath;
 				numericUpDownSecondsInterval.Value = settings.NetWorkCheckInterval;
 
-				result = UpdateDialogDataResult.getDone;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -77,7 +76,7 @@ namespace Brivelin.CyCore.Settings
 				// before any settings are loaded.
 				settings.NetWorkCheckInterval		= numericUpDownSecondsInterval.Value;
 
-				result = UpdateDialogDataResult.setDone;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			// The enabled state follows the stored UseNetwork after either direction, so the
@@ -123,7 +122,7 @@ namespace Brivelin.CyCore.Settings
 			checkBoxUseNetwork = new System.Windows.Forms.CheckBox();
 			textBoxNetworkLicenceLocation = new Infragistics.Win.UltraWinEditors.UltraTextEditor();
 			toolTip = new System.Windows.Forms.ToolTip(components);
-			numericUpDownSecondsInterval = new Brivelin.CyGUI.Controls.NumericEditor();
+			numericUpDownSecondsInterval = new Torvolio.CyGUI.Controls.NumericEditor();
 			labelNetworkLicenceLocation = new System.Windows.Forms.Label();
 			labelMinutes = new System.Windows.Forms.Label();
 			((System.ComponentModel.ISupportInitialize)(this.textBoxNetworkLicenceLocation)).BeginInit();

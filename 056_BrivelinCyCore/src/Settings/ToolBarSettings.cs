@@ -1,10 +1,9 @@
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu.Rendering;
-using Brivelin.CyMath;
-using Brivelin.CuInterface;
-using Brivelin.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu.Rendering;
+using Torvolio.CyMath;
+using Torvolio.CyGUI.Base;
 
-namespace Brivelin.CyCore.Settings
+namespace Torvolio.CyCore.Settings
 {
 	/// <summary>
 	/// These are process-wide static defaults deciding which menu entries and toolbar buttons are

@@ -1,11 +1,11 @@
 using System;
 using System.ComponentModel;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 using System.Resources;
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 using Infragistics.Win.Misc;
 
-namespace Brivelin.CyCore.Settings
+namespace Torvolio.CyCore.Settings
 {
 	/// <summary>
 	/// Summary description for ToolSettingsPage.
@@ -16,7 +16,7 @@ namespace Brivelin.CyCore.Settings
 		private System.Windows.Forms.Button buttonDeselectAll;
 		private System.Windows.Forms.Button buttonSelectAll;
 		private System.Windows.Forms.Button buttonInvert;
-		private Brivelin.PrilaZo.Windows.Forms.CheckableTypeListBox checkableTypeListBoxPlacementTools;
+		private Torvolio.PrilaZo.Windows.Forms.CheckableTypeListBox checkableTypeListBoxPlacementTools;
 		private System.Windows.Forms.Label labelChooseTools;
 		/// <summary> 
 		/// Required designer variable.
@@ -43,7 +43,7 @@ namespace Brivelin.CyCore.Settings
 				this.preInitText = resources.GetString(A.PP.L(16298));
 			}
 			else
-				this.InitializePage();
+				this.InitializeComponent();
 		}
 
 		/// <summary>
@@ -70,7 +70,7 @@ namespace Brivelin.CyCore.Settings
 		{
 			base.PostInitialize ();
 
-			InitializePage();
+			InitializeComponent();
 		}
 		#endregion
 		#region Button	: Select all
@@ -103,23 +103,23 @@ namespace Brivelin.CyCore.Settings
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.nothing;
+				return UpdateDialogDataResult.NoOperation;
 
 			ToolSettings toolSettings = this.Data as ToolSettings;
 
 			if (toolSettings == null)
-				return UpdateDialogDataResult.unknownData;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			this.updatingDialogData = true;
 			
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
 			{
-				result =  UpdateDialogDataResult.getDone;
+				result =  UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
-				result = UpdateDialogDataResult.setDone;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			this.updatingDialogData = false;
@@ -152,7 +152,7 @@ namespace Brivelin.CyCore.Settings
 		{
 			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(ToolSettingsPage));
 			this.groupBoxAllowedTools = new UltraGroupBox();
-			this.checkableTypeListBoxPlacementTools = new Brivelin.PrilaZo.Windows.Forms.CheckableTypeListBox();
+			this.checkableTypeListBoxPlacementTools = new Torvolio.PrilaZo.Windows.Forms.CheckableTypeListBox();
 			this.buttonDeselectAll = new System.Windows.Forms.Button();
 			this.buttonInvert = new System.Windows.Forms.Button();
 			this.buttonSelectAll = new System.Windows.Forms.Button();

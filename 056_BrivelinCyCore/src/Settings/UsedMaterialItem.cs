@@ -1,4 +1,4 @@
-namespace Brivelin.CyCore.Settings
+namespace Torvolio.CyCore.Settings
 {
 	/// <summary>
 	/// Name of a recently used material and how often it was used.

@@ -1,19 +1,18 @@
 using System;
 using System.Windows.Forms;
 using System.ComponentModel;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo.Language;
+using Torvolio.CyGUI.Base;
 
-namespace Brivelin.CyCore.Settings
+namespace Torvolio.CyCore.Settings
 {
 	/// <summary>
 	/// Summary description for WalkthroughSettingsPage.
 	/// </summary>
-	public class WalkthroughSettingsPage : Brivelin.CyGUI.Base.CyUserDialogPage
+	public class WalkthroughSettingsPage : Torvolio.CyGUI.Base.CyUserDialogPage
 	{
 		private System.Windows.Forms.GroupBox groupBox1;
 		private System.Windows.Forms.ComboBox comboBoxMoveForward;
-		private Brivelin.CyGUI.Controls.NumericEditor numericEditorMovementSpeed;
+		private Torvolio.CyGUI.Controls.NumericEditor numericEditorMovementSpeed;
 		private System.Windows.Forms.Label labelMoveForward;
 		private System.Windows.Forms.ComboBox comboBoxMoveBackward;
 		private System.Windows.Forms.Label labelMoveBackward;
@@ -22,18 +21,18 @@ namespace Brivelin.CyCore.Settings
 		private System.Windows.Forms.ComboBox comboBoxMoveRight;
 		private System.Windows.Forms.Label labelMoveRight;
 		private System.Windows.Forms.Label labelMovementSpeed;
-		private Brivelin.CyGUI.Controls.NumericEditor numericEditorRotationSensitivity;
+		private Torvolio.CyGUI.Controls.NumericEditor numericEditorRotationSensitivity;
 		private System.Windows.Forms.Label labelRotationSensitivity;
 		private System.Windows.Forms.Label labelRotationSpeed;
-		private Brivelin.CyGUI.Controls.NumericEditor numericEditorRotationSpeed;
+		private Torvolio.CyGUI.Controls.NumericEditor numericEditorRotationSpeed;
 		private System.Windows.Forms.Label labelShift;
 		private System.Windows.Forms.Label labelShiftSpeedupFactor;
-		private Brivelin.CyGUI.Controls.NumericEditor numericEditorShiftSpeedupFactor;
+		private Torvolio.CyGUI.Controls.NumericEditor numericEditorShiftSpeedupFactor;
 		private System.Windows.Forms.Label labelElevation;
-		private Brivelin.CyGUI.Controls.NumericEditor numericEditorElevationPerPixel;
+		private Torvolio.CyGUI.Controls.NumericEditor numericEditorElevationPerPixel;
 		private System.Windows.Forms.Label labelElevationPerPixel;
 		private System.Windows.Forms.Label labelInitialHeightOfEye;
-		private Brivelin.CyGUI.Controls.NumericEditor numericEditorInitialEyeHeight;
+		private Torvolio.CyGUI.Controls.NumericEditor numericEditorInitialEyeHeight;
 		private System.Windows.Forms.GroupBox groupBoxSpeed;
 		/// <summary>
 		/// Required designer variable.
@@ -60,7 +59,7 @@ namespace Brivelin.CyCore.Settings
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if ( updatingDialogData )
-				return UpdateDialogDataResult.nothing;
+				return UpdateDialogDataResult.NoOperation;
 
 			updatingDialogData = true;
 
@@ -68,7 +67,7 @@ namespace Brivelin.CyCore.Settings
 			if ( settings == null )
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.unknownData;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
 			UpdateDialogDataResult result;
@@ -89,7 +88,7 @@ namespace Brivelin.CyCore.Settings
 				numericEditorRotationSpeed.Value		= settings.RotationSpeed;
 				numericEditorShiftSpeedupFactor.Value	= settings.ShiftSpeedupFactor;
 
-				result = UpdateDialogDataResult.getDone;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -101,7 +100,7 @@ namespace Brivelin.CyCore.Settings
 				settings.RotationSpeed					= numericEditorRotationSpeed.Value;
 				settings.ShiftSpeedupFactor				= numericEditorShiftSpeedupFactor.Value;
 
-				result = UpdateDialogDataResult.setDone;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			updatingDialogData = false;
@@ -121,19 +120,19 @@ namespace Brivelin.CyCore.Settings
 			this.labelMoveRight = new System.Windows.Forms.Label();
 			this.comboBoxMoveForward = new System.Windows.Forms.ComboBox();
 			this.labelMoveForward = new System.Windows.Forms.Label();
-			this.numericEditorInitialEyeHeight = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditorInitialEyeHeight = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.labelInitialHeightOfEye = new System.Windows.Forms.Label();
-			this.numericEditorShiftSpeedupFactor = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditorShiftSpeedupFactor = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.labelShiftSpeedupFactor = new System.Windows.Forms.Label();
-			this.numericEditorRotationSensitivity = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditorRotationSensitivity = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.labelRotationSensitivity = new System.Windows.Forms.Label();
 			this.labelRotationSpeed = new System.Windows.Forms.Label();
-			this.numericEditorRotationSpeed = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditorRotationSpeed = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.labelShift = new System.Windows.Forms.Label();
-			this.numericEditorElevationPerPixel = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditorElevationPerPixel = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.labelElevationPerPixel = new System.Windows.Forms.Label();
 			this.labelElevation = new System.Windows.Forms.Label();
-			this.numericEditorMovementSpeed = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditorMovementSpeed = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.labelMovementSpeed = new System.Windows.Forms.Label();
 			this.groupBoxSpeed = new System.Windows.Forms.GroupBox();
 			this.groupBox1.SuspendLayout();
@@ -215,7 +214,7 @@ namespace Brivelin.CyCore.Settings
 			this.numericEditorInitialEyeHeight.MinValue = 0.05;
 			this.numericEditorInitialEyeHeight.Name = A.PP.L(43901);
 			this.numericEditorInitialEyeHeight.Value = 1.7;
-			this.numericEditorInitialEyeHeight.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Length;
+			this.numericEditorInitialEyeHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// labelInitialHeightOfEye
 			// 
@@ -231,7 +230,7 @@ namespace Brivelin.CyCore.Settings
 			this.numericEditorShiftSpeedupFactor.MinValue = 0.1;
 			this.numericEditorShiftSpeedupFactor.Name = A.PP.L(43979);
 			this.numericEditorShiftSpeedupFactor.Value = 1d;
-			this.numericEditorShiftSpeedupFactor.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Movement;
+			this.numericEditorShiftSpeedupFactor.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// labelShiftSpeedupFactor
 			// 
@@ -247,7 +246,7 @@ namespace Brivelin.CyCore.Settings
 			this.numericEditorRotationSensitivity.MinValue = 0.1;
 			this.numericEditorRotationSensitivity.Name = A.PP.L(44065);
 			this.numericEditorRotationSensitivity.Value = 1d;
-			this.numericEditorRotationSensitivity.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Movement;
+			this.numericEditorRotationSensitivity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// labelRotationSensitivity
 			// 
@@ -269,7 +268,7 @@ namespace Brivelin.CyCore.Settings
 			this.numericEditorRotationSpeed.MinValue = 0.05;
 			this.numericEditorRotationSpeed.Name = A.PP.L(44182);
 			this.numericEditorRotationSpeed.Value = 0.75;
-			this.numericEditorRotationSpeed.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Velocity;
+			this.numericEditorRotationSpeed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// labelShift
 			// 
@@ -286,7 +285,7 @@ namespace Brivelin.CyCore.Settings
 			this.numericEditorElevationPerPixel.MinValue = 0.05;
 			this.numericEditorElevationPerPixel.Name = A.PP.L(44248);
 			this.numericEditorElevationPerPixel.Value = 0.1;
-			this.numericEditorElevationPerPixel.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Length;
+			this.numericEditorElevationPerPixel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// labelElevationPerPixel
 			// 
@@ -308,7 +307,7 @@ namespace Brivelin.CyCore.Settings
 			this.numericEditorMovementSpeed.MinValue = 0.05;
 			this.numericEditorMovementSpeed.Name = A.PP.L(44357);
 			this.numericEditorMovementSpeed.Value = 2.5;
-			this.numericEditorMovementSpeed.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Length;
+			this.numericEditorMovementSpeed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// labelMovementSpeed
 			// 

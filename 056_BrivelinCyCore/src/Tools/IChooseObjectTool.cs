@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CyCore.Tools
+namespace Torvolio.CyCore.Tools
 {
     /// <summary>
     /// Exposes detection arguments and a settable current object for tools that choose a

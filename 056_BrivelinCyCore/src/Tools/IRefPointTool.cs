@@ -1,6 +1,6 @@
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
-namespace Brivelin.CyCore.Tools
+namespace Torvolio.CyCore.Tools
 {
 	#region IRefPointTool Interface
 	/// <summary>

@@ -1,13 +1,13 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyCore.Collections;
 using System.Resources;
 
-namespace Brivelin.CyCore.Tools
+namespace Torvolio.CyCore.Tools
 {
 	/// <summary>
 	/// Summary description for NextPointOptionsControl.
@@ -54,7 +54,7 @@ namespace Brivelin.CyCore.Tools
             {
                 // The Done button is shown only when the tool asks for it; with no Tool parent it
                 // keeps its designer visibility.
-                this.ButtonDone.Visible = tool.WithDone;
+                this.ButtonDone.Visible = tool.IsDoneByEnter;
             }
 		}
 
@@ -107,7 +107,7 @@ namespace Brivelin.CyCore.Tools
             {
                 ParentTool.CurrentTransferPoint.CopyValuesFrom(v);
                 Tool.Result result = ParentTool.TransferPoint();
-                ParentTool.HandleToolResult();
+                ParentTool.HandleToolResult(result);
 				ParentTool.UpdateAllViews(ViewUpdateReason.DrawCursor);
             }
 
@@ -119,9 +119,9 @@ namespace Brivelin.CyCore.Tools
         {
             Tool.Result result = ParentTool.Finish(false);
 
-            // NotDone means the tool keeps running, so it is only popped from the tool stack once
+            // GoOn means the tool keeps running, so it is only popped from the tool stack once
             // it has finished.
-            if (result != Tool.Result.NotDone)
+            if (result != Tool.Result.GoOn)
             {
                 Tool tool = ParentTool.Document.ToolStack.Pop(result);
             }
@@ -207,9 +207,9 @@ namespace Brivelin.CyCore.Tools
 		private void InitializeComponent()
 		{
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(NextPointOptionsControl));
-            this.CtlDistance = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.CtlDistance = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ButtonAccept = new System.Windows.Forms.Button();
-            this.CtlAngle = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.CtlAngle = new Torvolio.CyGUI.Controls.NumericEditor();
             this.LblDistance = new Label();
             this.LblAngle = new Label();
             this.ButtonDone = new System.Windows.Forms.Button();
@@ -223,7 +223,7 @@ namespace Brivelin.CyCore.Tools
             this.CtlDistance.MinValue = -100;
             this.CtlDistance.Name = A.PP.L(36653);
             this.CtlDistance.Value = 1D;
-            this.CtlDistance.ValueType = NumericValueType.WorldLength;
+            this.CtlDistance.ValueType = NumericValueType.Length;
             this.CtlDistance.ValueChanging += new EventHandler(this.CtlDistance_ValueChanging);
             this.CtlDistance.ValueChanged += new EventHandler(this.CtlDistance_ValueChanged);
 

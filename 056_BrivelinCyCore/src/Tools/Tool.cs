@@ -2,22 +2,22 @@ using System;
 using System.Windows.Forms;
 using System.Diagnostics;
 using System.Drawing;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools.MultiSelection;
-using Brivelin.CyCore.Tools.PointConstruction;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Settings;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Windows.Forms;
-using Brivelin.CyVisu.Public;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools.MultiSelection;
+using Torvolio.CyCore.Tools.PointConstruction;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Settings;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Windows.Forms;
+using Torvolio.CyVisu.Public;
 using Infragistics.Win.UltraWinTree;
 using Infragistics.Win.UltraWinToolbars;
-using Brivelin.CyGUI;
-using Cursor = Brivelin.CyCore.Cursors.Cursor;
+using Torvolio.CyGUI;
+using Cursor = Torvolio.CyCore.Cursors.Cursor;
 
-namespace Brivelin.CyCore.Tools
+namespace Torvolio.CyCore.Tools
 {
 	/// <summary>
 	/// Base class for interactive tools.
@@ -77,6 +77,10 @@ namespace Brivelin.CyCore.Tools
 		protected ToolOptionsControl optionsControl;
 		protected ToolFlags flags;
 		protected object resultingObject;
+		/// <summary>
+		/// The plane the point tools work on, when they work on another plane than the foil's.
+		/// </summary>
+		protected Plane referencePlane;
 
 		// private fields, properties
 
@@ -512,7 +516,7 @@ namespace Brivelin.CyCore.Tools
 			{
 				// Errors are logged and the tool goes on, so a failing key handler never ends the
 				// tool.
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 				return Result.GoOn;
 			}
 		}
@@ -566,7 +570,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 				return Result.GoOn;
 			}
 		}
@@ -618,7 +622,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 				return Result.GoOn;
 			}
 		}
@@ -642,7 +646,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 				return Result.GoOn;
 			}
 		}
@@ -785,7 +789,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -808,7 +812,21 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+			}
+		}
+
+
+		/// <summary>
+		/// Takes this tool off the document's tool stack when a result that did not come through
+		/// the stack (e.g. a point typed in an options control) ends it.
+		/// </summary>
+		public void HandleToolResult(Result result)
+		{
+			ToolStack toolStack = document.ToolStack;
+			if (toolStack != null && result != Result.GoOn)
+			{
+				toolStack.Pop(result);
 			}
 		}
 
@@ -829,7 +847,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -847,7 +865,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -866,7 +884,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -908,7 +926,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -927,7 +945,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -947,7 +965,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -967,7 +985,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -987,7 +1005,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1007,7 +1025,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1044,7 +1062,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1063,7 +1081,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1090,7 +1108,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(null, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1135,7 +1153,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 				return Result.GoOn;
 			}
 		}
@@ -1175,7 +1193,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1246,7 +1264,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1320,7 +1338,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1364,7 +1382,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1407,7 +1425,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(this, exc.StackTrace, LoggingType.Error);
 			}
 		}
 
@@ -1454,6 +1472,13 @@ namespace Brivelin.CyCore.Tools
 		}
 
 
+		/// <summary>
+		/// Called on the active tool after an undo or redo step of its document.
+		/// </summary>
+		public virtual void OnUndoRedo(UndoRedo.UndoRedoData undoRedoData)
+		{
+		}
+
 		public virtual void OnDeactivate()
 		{
 			if (toolConstraintStack != null)
@@ -1467,6 +1492,23 @@ namespace Brivelin.CyCore.Tools
 			{
 				Application.CloseToolOptionsWindow();
 			}
+		}
+
+
+		/// <summary>
+		/// Called when the tool leaves the tool stack with its result.
+		/// </summary>
+		public virtual void OnDeactivate(Result result)
+		{
+			OnDeactivate();
+		}
+
+
+		/// <summary>
+		/// Called when the user changed the tool's properties in its dialog or options control.
+		/// </summary>
+		public virtual void OnPropertiesChanged(int caseID, DialogEventArgs e)
+		{
 		}
 
 
@@ -1537,7 +1579,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(null, exc.StackTrace, LoggingType.Error);
 				return 0;
 			}
 		}
@@ -1595,7 +1637,7 @@ namespace Brivelin.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
+				Logging.Log(null, exc.StackTrace, LoggingType.Error);
 				return null;
 			}
 		}

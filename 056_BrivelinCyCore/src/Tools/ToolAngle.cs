@@ -1,22 +1,20 @@
 using System.Windows.Forms;
 
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Ribbon;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Ribbon;
 
-using Brivelin.CyCore.CommandsOld;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Commands;
+using Torvolio.PrilaZo;
 
 
-namespace Brivelin.CyCore.Tools {
+namespace Torvolio.CyCore.Tools {
   /// <summary>
   /// Angle tool that collects numberOfPoints picks exclusively. The status text advances with each
   /// picked point: a first point, then a reference line, then the target.

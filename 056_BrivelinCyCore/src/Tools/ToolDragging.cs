@@ -2,17 +2,14 @@ using System;
 using System.Drawing;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using Brivelin.CyCore.Geometry;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Constraints;
-using Brivelin.CyCore.Tools.AdditionalParameter;
-using Brivelin.CyCore.Tools.MultiSelection;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools.MultiSelection;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
 
-namespace Brivelin.CyCore.Tools
+namespace Torvolio.CyCore.Tools
 {
 	public class ToolDragging : Tool
 	{
@@ -101,7 +98,7 @@ namespace Brivelin.CyCore.Tools
 			newCoords = null;
 			// oldCoords is a copy, so the object's own resize data is not changed by Translate.
 			oldCoords = new Poly3(resizeData as Poly3);
-			bool b = di.Translate (oldCoords, this.translation, out newCoords);
+			bool b = di.GetPolyFromDragInformation(oldCoords, this.translation, ref newCoords);
 
 			return ((newCoords != null));
 		}
@@ -188,8 +185,8 @@ namespace Brivelin.CyCore.Tools
 
 					double parameter = 0;
 
-					Vector3 ptWC = Vector3.PlumbPoint(this.currentPoint, rayInWC.origin, rayInWC.origin + rayInWC.direction, out parameter);
-					Vector3 ptWCnew = Vector3.PlumbPoint(ptWC, rayInWCNew.origin, rayInWCNew.origin + rayInWCNew.direction, out parameter);
+					Vector3 ptWC = Vector3.PlumbPoint(this.currentPoint, rayInWC.origin, rayInWC.origin + rayInWC.direction, ref parameter);
+					Vector3 ptWCnew = Vector3.PlumbPoint(ptWC, rayInWCNew.origin, rayInWCNew.origin + rayInWCNew.direction, ref parameter);
 
 					if (ptWCnew != null)
 					{
@@ -240,7 +237,7 @@ namespace Brivelin.CyCore.Tools
 			// translation; the constraint stack may replace it.
 			Vector3 point = selectionModification.MutationOrigin + this.translation;
 			
-			bool wasConstrained = selectionModification.ToolConstraintStack.ConstrainPoint(this, out point);
+			bool wasConstrained = selectionModification.ToolConstraintStack.ConstrainPoint(this, ref point);
 		
 			return point;
 		}

@@ -1,17 +1,13 @@
 using System.Windows.Forms;
-using Brivelin.CyCore.Geometry;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Constraints;
-using Brivelin.CyCore.Math;
-using Brivelin.CyCore.Tools.AdditionalParameter;
-using Brivelin.CyCore.Tools.MultiSelection;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools.MultiSelection;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
 
 
 
-namespace Brivelin.CyCore.Tools
+namespace Torvolio.CyCore.Tools
 {
 	/// <summary>
 	/// Tool for mirroring the selected objects.
@@ -121,7 +117,7 @@ namespace Brivelin.CyCore.Tools
 
 			Vector3 point = selectionModification.MutationOrigin + this.translation;
 			
-			bool wasConstrained = selectionModification.ToolConstraintStack.ConstrainPoint(this, out point);
+			bool wasConstrained = selectionModification.ToolConstraintStack.ConstrainPoint(this, ref point);
 		
 			return point;
 		}

@@ -2,14 +2,14 @@ using System;
 using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyCore.Collections;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyCore.Collections;
+using Torvolio.PrilaZo.Configuration;
 using System.Resources;
 
-namespace Brivelin.CyCore.Tools
+namespace Torvolio.CyCore.Tools
 {
 	/// <summary>
 	/// Summary description for ToolPlaceOptionsControl.
@@ -142,8 +142,8 @@ namespace Brivelin.CyCore.Tools
 		{
 			this.components = new System.ComponentModel.Container();
             ComponentResourceManager resources = new ComponentResourceManager(typeof(ToolPlaceOptionsControl));
-            this.CtlAngle = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.CtlAngleStep = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.CtlAngle = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.CtlAngleStep = new Torvolio.CyGUI.Controls.NumericEditor();
             this.LblAngle = new Label();
             this.LblAngleStep = new Label();
             this.ButtonStore = new Button();

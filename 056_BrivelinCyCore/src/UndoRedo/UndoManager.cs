@@ -3,10 +3,10 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
-using Brivelin.CyCore.Collections;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore.Collections;
+using Torvolio.PrilaZo;
 
-namespace Brivelin.CyCore.UndoRedo
+namespace Torvolio.CyCore.UndoRedo
 {
     /**********************************************************************/
 
@@ -248,7 +248,7 @@ namespace Brivelin.CyCore.UndoRedo
 			{
                 // An empty or null description falls back to a generic resource string, and the
                 // type text below is appended to it.
-                desc = ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1369_Undo);
+                desc = ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1369_Undo);
 			}
 
 			if (addUndoTypeText)
@@ -256,36 +256,36 @@ namespace Brivelin.CyCore.UndoRedo
 				switch (type)
 				{
 					case UndoType.Changed:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1303_Changing);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1303_Changing);
 						break;
                     case UndoType.Deleted:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1321_Deleting);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1321_Deleting);
 						break;
                     case UndoType.Inserted:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1339_Inserting);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1339_Inserting);
 						break;
                     case UndoType.Moved:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1363_Moving);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1363_Moving);
 						break;
                     case UndoType.Resized:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1351_Resizing);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1351_Resizing);
 						break;
                     case UndoType.Rotated:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1357_Rotating);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1357_Rotating);
 						break;
                     case UndoType.Mirrored:
                         // Mirrored and Transformed reuse the rotating text, so these three types
                         // show the same suffix in the list box.
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1357_Rotating);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1357_Rotating);
 						break;
                     case UndoType.Transformed:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1357_Rotating);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1357_Rotating);
 						break;
                     case UndoType.MaterialDropped:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1381_MaterialDropped);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1381_MaterialDropped);
 						break;
                     case UndoType.TextureDropped:
-                        desc += ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1381_TextureDropped);
+                        desc += ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1381_TextureDropped);
 						break;
 				}
 			}
@@ -329,7 +329,7 @@ namespace Brivelin.CyCore.UndoRedo
 			// If there's no entry opened then throw an exception
 			if (currentEntry == null)
 			{
-				throw new BaseInvalidOperationException(string.Format(ResourceHelper.GetString(Brivelin.CyGUI.Res.String.IDS_1312_CurrentEntryIsNull), Brivelin.CyGUI.Res.String.IDS_1312_CurrentEntryIsNull));
+				throw new BaseInvalidOperationException(string.Format(ResourceHelper.GetString(Torvolio.CyGUI.Res.String.IDS_1312_CurrentEntryIsNull), Torvolio.CyGUI.Res.String.IDS_1312_CurrentEntryIsNull));
 			}
 
 			// If the entry is to store a deletion then make additional backups
@@ -386,7 +386,7 @@ namespace Brivelin.CyCore.UndoRedo
 			currentEntry = null;
             if (document != null)
             {
-                document.UpdateDataBaseModificationStatus(true);
+                document.SetDirtyFlag(true);
             }
 		}
 
@@ -400,7 +400,7 @@ namespace Brivelin.CyCore.UndoRedo
 		{
 			// Dereferences obj before any checks, so a null obj throws here instead of returning
 			// false.
-			return AddOneEntry(type, obj, obj.GetTypeName());
+			return AddOneEntry(type, obj, obj.GetTypeName(Torvolio.CyGUI.Base.TypeNameCase.Singular));
 		}
 
 		/// <summary>
@@ -577,6 +577,7 @@ namespace Brivelin.CyCore.UndoRedo
 
                 // Do the actual undo operation
                 BaseObjectCollList affectedObjs = currentEntry.UndoRedo(true);
+                new UndoRedoData(currentEntry, true).Notify(document);
 
 				// Now clean up the original entry
 				currentEntry.Clear();
@@ -590,7 +591,7 @@ namespace Brivelin.CyCore.UndoRedo
 
                 if (document != null)
                 {
-                    document.UpdateDataBaseModificationStatus(true);
+                    document.SetDirtyFlag(true);
                 }
                 
 				// Marks that the next recorded element must discard the redo stack; Redo leaves
@@ -698,6 +699,7 @@ namespace Brivelin.CyCore.UndoRedo
 
                 // Do the actual redo operation
                 BaseObjectCollList affectedObjs = currentEntry.UndoRedo(false);
+                new UndoRedoData(currentEntry, false).Notify(document);
 
 				// Now clean up the original entry
 				currentEntry.Clear();
@@ -708,7 +710,7 @@ namespace Brivelin.CyCore.UndoRedo
                 
                 if (document != null)
                 {
-                    document.UpdateDataBaseModificationStatus(true);
+                    document.SetDirtyFlag(true);
                 }
             }
 		}

@@ -1,6 +1,6 @@
 using System;
-using Brivelin.CyCore.UndoRedo;
-namespace Brivelin.CyCore.UndoRedo
+using Torvolio.CyCore.UndoRedo;
+namespace Torvolio.CyCore.UndoRedo
 {
     /**********************************************************************/
 

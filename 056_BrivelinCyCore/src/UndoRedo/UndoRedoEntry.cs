@@ -1,11 +1,11 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
 
-namespace Brivelin.CyCore.UndoRedo
+namespace Torvolio.CyCore.UndoRedo
 {
     /**********************************************************************/
 
@@ -197,7 +197,7 @@ namespace Brivelin.CyCore.UndoRedo
                 BaseObject bObj = Enum.Current as BaseObject;
 				if(bObj != null)
 				{
-					Brivelin.CyCore.Collections.IIBaseObjectEnumerator listEnum = affectedObjects.GetEnumerator();
+					Torvolio.CyCore.Collections.IIBaseObjectEnumerator listEnum = affectedObjects.GetEnumerator();
 
 					try
 					{

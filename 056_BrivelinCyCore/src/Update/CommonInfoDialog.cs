@@ -5,16 +5,16 @@ using System.Drawing;
 using System.IO;
 using System.Net;
 using System.Windows.Forms;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Bits;
-using Brivelin.PrilaZo.Update;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Bits;
+using Torvolio.PrilaZo.Update;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinToolTip;
 
-namespace Brivelin.CyCore.Update
+namespace Torvolio.CyCore.Update
 {
 	/// <summary>
 	/// Dialog whose list, labels and timer depend on the DialogScenario. It can switch itself from
@@ -80,7 +80,7 @@ namespace Brivelin.CyCore.Update
 		}
 
 		public CommonInfoDialog(DialogScenario dialogScenario)
-			: base(DialogCreateFlags.HidePlaces)
+			: base(DialogCreateFlags.None)
 		{
 			pendingToolTipRequests = new List<CommonInfoListBoxItem>();
 			InitializeComponent();
@@ -701,7 +701,7 @@ namespace Brivelin.CyCore.Update
 			this.lblDesc = new System.Windows.Forms.Label();
 			this.lblHint = new System.Windows.Forms.Label();
 			this.ttManager = new Infragistics.Win.UltraWinToolTip.UltraToolTipManager(this.components);
-			this.lnkMoreInfo = new Brivelin.CyGUI.Controls.CyLinkLabel();
+			this.lnkMoreInfo = new Torvolio.CyGUI.Controls.CyLinkLabel();
 			this.contextMenu = new System.Windows.Forms.ContextMenuStrip(this.components);
 			this.toolMenuSuspend = new System.Windows.Forms.ToolStripMenuItem();
 			this.toolMenuResume = new System.Windows.Forms.ToolStripMenuItem();

@@ -1,6 +1,6 @@
 using System;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	#region GetDrawingRectFlags Enum
 	/// <summary>

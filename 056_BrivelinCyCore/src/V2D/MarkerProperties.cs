@@ -1,12 +1,12 @@
 using System;
 using System.Drawing;
 using System.Runtime.Serialization;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.PrilaZo.Configuration;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Dialog data holding one marker colour; black by default and when no stored default exists.

@@ -4,7 +4,7 @@ using System.Drawing.Drawing2D;
 using System.Runtime.Serialization;
 using System.Collections.Generic;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Arc stored as a filled polygon outline; all data lives in V2DPolygon.
@@ -13,17 +13,17 @@ namespace Brivelin.CyCore.V2D
 	public class V2DArc : V2DPolygon
 	{
 		#region Constructors
-		public V2DArc (Brivelin.CyMath.Geo2D.Poly2 poly, Brivelin.CyGUI.Drawing.FillProperties fillProperties, Brivelin.CyGUI.Drawing.LineProperties lineProperties, V2DObjectBehaviorFlags behaviorFlags)
+		public V2DArc (Torvolio.CyMath.Geo2D.Poly2 poly, Torvolio.CyGUI.Drawing.FillProperties fillProperties, Torvolio.CyGUI.Drawing.LineProperties lineProperties, V2DObjectBehaviorFlags behaviorFlags)
 			: base (poly, fillProperties, lineProperties, behaviorFlags)
 		{
 		}
 
-		public V2DArc (Brivelin.CyMath.Geo2D.Poly2Ex poly, Brivelin.CyGUI.Drawing.FillProperties fillProperties, Brivelin.CyGUI.Drawing.LineProperties lineProperties, V2DObjectBehaviorFlags behaviorFlags)
+		public V2DArc (Torvolio.CyMath.Geo2D.Poly2Ex poly, Torvolio.CyGUI.Drawing.FillProperties fillProperties, Torvolio.CyGUI.Drawing.LineProperties lineProperties, V2DObjectBehaviorFlags behaviorFlags)
 			: base (poly, fillProperties, lineProperties, behaviorFlags)
 		{
 		}
 		
-		public V2DArc (Brivelin.CyMath.Geo2D.Poly2Ex poly, Brivelin.CyGUI.Drawing.FillProperties fillProperties, Brivelin.CyGUI.Drawing.LineProperties lineProperties, V2DObjectBehaviorFlags behaviorFlags, int priority)
+		public V2DArc (Torvolio.CyMath.Geo2D.Poly2Ex poly, Torvolio.CyGUI.Drawing.FillProperties fillProperties, Torvolio.CyGUI.Drawing.LineProperties lineProperties, V2DObjectBehaviorFlags behaviorFlags, int priority)
 			: base (poly, fillProperties, lineProperties, behaviorFlags, priority)
 		{
 		}
@@ -66,7 +66,7 @@ namespace Brivelin.CyCore.V2D
 
 				// Custom fill uses a hatch texture built for the current view; other styles use
 				// the fill's own brush.
-				if (fillProperties.FillStyle == Brivelin.CyGUI.Drawing.FillStyle.CYFS_CUSTOM)
+				if (fillProperties.FillStyle == Torvolio.CyGUI.Drawing.FillStyle.CustomHatch)
 				{
 					Rectangle textureRect;
 					PointF referencePointDC;
@@ -79,9 +79,9 @@ namespace Brivelin.CyCore.V2D
 				{
 					using (brush)
 					{
-						Brivelin.CyMath.Geo2D.Poly2		polygon;
+						Torvolio.CyMath.Geo2D.Poly2		polygon;
 						Point[]							dcPoly;
-						Brivelin.CyMath.Collections.IPoly2Enumerator enumerator = poly.Contours.GetEnumerator ();
+						Torvolio.CyMath.Collections.IPoly2Enumerator enumerator = poly.Contours.GetEnumerator ();
 
 						GraphicsPath graphicsPath = new GraphicsPath();
 						List<Point> pointList = new List<Point>();
@@ -104,7 +104,7 @@ namespace Brivelin.CyCore.V2D
 
 						if (fillProperties.IsTransformableBrush (brush))
 						{
-							Rectangle referenceRect = Brivelin.CyGUI.Drawing.DrawUtil.ComputeBounds (pointList.ToArray ());
+							Rectangle referenceRect = Torvolio.CyGUI.Drawing.DrawUtil.ComputeBounds (pointList.ToArray ());
 							fillProperties.TransformBrush (brush, referenceRect);					
 						}
 
@@ -114,11 +114,11 @@ namespace Brivelin.CyCore.V2D
 
 				// draw rand
 				Pen	linePen = null;
-				if (lineProperties.LineStyle == Brivelin.CyGUI.Drawing.LineStyle.CYLS_AES_EISENBAHN)
+				if (lineProperties.LineStyle == Torvolio.CyGUI.Drawing.LineStyle.DinLineStyle)
 				{
 					// This line style needs an object to scale against, so a 10-unit horizontal
 					// dummy line is passed.
-					V2DObject vDummy = new V2DLine (new Brivelin.CyMath.Geo2D.Line2 (0, 0, 10, 0), lineProperties, V2DObjectBehaviorFlags.None);
+					V2DObject vDummy = new V2DLine (new Torvolio.CyMath.Geo2D.Line2 (0, 0, 10, 0), lineProperties, V2DObjectBehaviorFlags.None);
 					linePen = viewMap.CreateScaledPen (lineProperties, graphics, vDummy);
 				}
 				else
@@ -131,9 +131,9 @@ namespace Brivelin.CyCore.V2D
 				{
 					using (linePen)
 					{
-					Brivelin.CyMath.Geo2D.Poly2 polygon;
+					Torvolio.CyMath.Geo2D.Poly2 polygon;
 						Point[]					dcPoly;
-						Brivelin.CyMath.Collections.IPoly2Enumerator	enumerator	= poly.Contours.GetEnumerator ();
+						Torvolio.CyMath.Collections.IPoly2Enumerator	enumerator	= poly.Contours.GetEnumerator ();
 
 						while (enumerator.MoveNext ())
 						{
@@ -152,7 +152,7 @@ namespace Brivelin.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Brivelin.PrilaZo.Logging.Log (this, exc.StackTrace, Brivelin.PrilaZo.LoggingType.CYLT_CRITICAL);
+				Torvolio.PrilaZo.Logging.Log (this, exc.StackTrace, Torvolio.PrilaZo.LoggingType.Fatal);
 			}
 		}
 		#endregion Protected_Methods

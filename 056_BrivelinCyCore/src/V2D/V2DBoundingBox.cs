@@ -1,11 +1,11 @@
 using System;
 using System.Runtime.Serialization;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
 
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
     /// <summary>
     /// Summary description for BoundingBox.

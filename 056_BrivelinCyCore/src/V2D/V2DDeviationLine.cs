@@ -4,15 +4,14 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Collections;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo.Exceptions;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyGUI.Drawing;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	[Serializable()]
 	public class V2DDeviationLine : V2DLine
@@ -190,6 +189,16 @@ namespace Brivelin.CyCore.V2D
 			}
 		}
 		
+		/// <summary>
+		/// Puts the line onto the two points (view manager coordinates); the deviation pattern
+		/// then runs along the new line.
+		/// </summary>
+		public void SetP1AndP2(Vector2 p1, Vector2 p2)
+		{
+			line.p1.CopyValuesFrom(p1);
+			line.p2.CopyValuesFrom(p2);
+		}
+
 		/// <summary>
 		/// Creates an array of points for drawing the linear part of this object.
 		/// </summary>

@@ -6,17 +6,15 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyPlugIn;
-using Brivelin.CyObjBase;
-using Brivelin.CyProject;
-using Brivelin.CyCore.Dragging;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyPlugIn;
+using Torvolio.CyCore.Dragging;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Screen marker for a single DragPoint. The square, diamond or edge highlight is drawn in
@@ -212,7 +210,7 @@ namespace Brivelin.CyCore.V2D
             try
             {
                 Brush brush = fillProperties.CreateBrush();
-                Pen pen = lineProperties.CreateHairlinePen();
+                Pen pen = lineProperties.CreateHairlinePen(lineProperties.LineColor);
                 if (pen != null)
                 {
                     switch (lineProperties.LineStyle)
@@ -647,22 +645,24 @@ namespace Brivelin.CyCore.V2D
 		#region V2D defaults
 
 		#region V2D line properties
-		public LineProperties LineProps
+		public override LineProperties LineProps
 		{
 			get
 			{
 				return lineProperties;
 			}
+			set { lineProperties = value; }
 		}
 		#endregion
 
 		#region V2D fill properties
-		public FillProperties FillProps
+		public override FillProperties FillProps
 		{
 			get
 			{
 				return fillProperties;
 			}
+			set { fillProperties = value; }
 		}
 		#endregion
 		#endregion

@@ -2,15 +2,15 @@ using System;
 using System.Drawing;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Settings;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Settings;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Radial snap grid whose radials all pass through origin. It draws nothing, has no extent and

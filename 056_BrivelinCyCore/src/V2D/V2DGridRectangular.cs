@@ -3,18 +3,18 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Printing;
 using System.Runtime.Serialization;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
-using Brivelin.CyCore;
+using Torvolio.CyCore;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
 
-using Brivelin.CyGUI.Drawing;
-using Brivelin.PrilaZo.Drawing;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.PrilaZo.Drawing;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Rectangular dot grid anchored at origin with spacing stepX by stepY. Its extent is empty, so

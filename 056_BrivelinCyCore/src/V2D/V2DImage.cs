@@ -1,15 +1,15 @@
 using System;
 using System.Runtime.Serialization;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyGUI.Drawing;
 
-using Brivelin.CyCore.Graphics2D;
+using Torvolio.CyCore.Graphics2D;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Polygon filled with a texture that is stretched across the first two edges and rotated to
@@ -146,7 +146,7 @@ namespace Brivelin.CyCore.V2D
 
 				// Arrow pens are scaled from a horizontal line as wide as the polygon's bounding
 				// box.
-				if(lineProperties.LineStyle == LineStyle.Arrow)
+				if(lineProperties.LineStyle == LineStyle.DinLineStyle)
 				{
 					double len = poly.GetBBox().Width;
 

@@ -2,16 +2,16 @@ using System;
 using System.Drawing;
 using System.Runtime.Serialization;
 using System.Drawing.Drawing2D;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo.Collections;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyGUI.Base;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo.Collections;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyGUI.Base;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Insulation line drawn as a textured fill between the base line and an optional second edge;
@@ -122,7 +122,7 @@ namespace Brivelin.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
+				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
 				return null;
 			}
 		}
@@ -147,7 +147,7 @@ namespace Brivelin.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
+				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
 				return null;
 			}
 		}
@@ -192,7 +192,7 @@ namespace Brivelin.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
+				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
 				return null;
 			}
 		}
@@ -214,7 +214,7 @@ namespace Brivelin.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
+				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
 			}
 		}
 
@@ -265,7 +265,7 @@ namespace Brivelin.CyCore.V2D
 				BBox2			polyBBOX =  poly.GetBBox ();
 
 				bool isInView;
-				isInView = V2DPolygon.GetPolyRect (viewMap, graphics, polyBBOX, out textureRectangle, out deviceReferencePoint);
+				isInView = V2DPolygon.SetVisibleClipBoundsRect (viewMap, graphics, polyBBOX, out textureRectangle, out deviceReferencePoint);
 				if (!isInView) return null;
 
 				if (textureRectangle.Width == 0 || textureRectangle.Height == 0) return null;
@@ -310,7 +310,7 @@ namespace Brivelin.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
+				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
 				return null;
 			}
 			finally
@@ -438,7 +438,7 @@ namespace Brivelin.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
+				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
 				return;
 			}				
 		}
@@ -530,7 +530,7 @@ namespace Brivelin.CyCore.V2D
             }
             catch (Exception exc)
             {
-                Logging.Log(null, exc.StackTrace, LoggingType.CYLT_CRITICAL);
+                Logging.Log(null, exc.StackTrace, LoggingType.Fatal);
                 return null;
             }
         }

@@ -5,14 +5,14 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.PrilaZo;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyCore.Graphics2D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyCore.Graphics2D;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	[Serializable]
 	public class V2DLine : V2DObject
@@ -490,12 +490,13 @@ namespace Brivelin.CyCore.V2D
 				return line;
 			}
 		}
-		public LineProperties LineProps
+		public override LineProperties LineProps
 		{
 			get
 			{
 				return lineProperties;
 			}
+			set { lineProperties = value; }
 		}
 		#endregion Properties
 
@@ -656,8 +657,8 @@ namespace Brivelin.CyCore.V2D
                 standardPen.DashStyle = DashStyle.Custom;
                 #region get environment GeometricUnitsPerDrawingUnit and adjust Pen Width
 
-                if (!Brivelin.CyCore.Application.IsPrinting)  //for screen scale width
-                    lineProps.Width = Brivelin.CyGUI.Drawing.DrawUtil.ComputeAktivViewScaleValue(aktScale, aktViewScale, lineWidthpuffer) * 1.04F;
+                if (!Torvolio.CyCore.Application.IsPrinting)  //for screen scale width
+                    lineProps.Width = Torvolio.CyGUI.Drawing.DrawUtil.ComputeAktivViewScaleValue(aktScale, aktViewScale, lineWidthpuffer) * 1.04F;
                 standardPen.Width = lineProps.SetGraphicsUnitWidth(graphics);
                 lineProps.Width = lineWidthpuffer;
                 #endregion
@@ -667,7 +668,7 @@ namespace Brivelin.CyCore.V2D
 
                 // When printing, the hairline setting is always cleared, both the one passed in
                 // and the one derived above, so printed pens keep their real width.
-                if (Brivelin.CyCore.Application.IsPrinting)
+                if (Torvolio.CyCore.Application.IsPrinting)
                     ishairline = false;
                 #endregion
                 #region set Color and LineWith

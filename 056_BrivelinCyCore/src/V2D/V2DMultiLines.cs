@@ -1,17 +1,17 @@
 using System;
 using System.Runtime.Serialization;
 using System.Drawing;
-using Brivelin.BrasaVel.Graphics;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.Collections;
+using Torvolio.BrasaVel.Graphics;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Collections;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// A 2D view object consisting of several lines.
@@ -543,9 +543,10 @@ namespace Brivelin.CyCore.V2D
 		/// <summary>
 		/// Gets the line properties object of this V2DMultiLines object
 		/// </summary>
-		public LineProperties LineProps
+		public override LineProperties LineProps
 		{
 			get { return lineProperties; }
+			set { lineProperties = value; }
 		}
 
 		/// <summary>

@@ -2,14 +2,14 @@ using System;
 using System.Collections;
 using System.Runtime.Serialization;
 using System.Drawing;
-using Brivelin.BrasaVel.Graphics;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
-using Brivelin.PrilaZo;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.BrasaVel.Graphics;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CyGUI.Drawing;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Base class of all 2D view objects.
@@ -437,6 +437,24 @@ namespace Brivelin.CyCore.V2D
 		}
 	
 		#region properties
+		/// <summary>
+		/// Gets or sets the line properties; objects drawn without lines have none (null).
+		/// </summary>
+		public virtual LineProperties LineProps
+		{
+			get { return null; }
+			set { }
+		}
+
+		/// <summary>
+		/// Gets or sets the fill properties; objects drawn without a fill have none (null).
+		/// </summary>
+		public virtual FillProperties FillProps
+		{
+			get { return null; }
+			set { }
+		}
+
 		/// <summary>
 		/// Gets or sets the owner.
 		/// </summary>

@@ -1,14 +1,14 @@
 using System;
 using System.Collections;
 using System.Runtime.Serialization;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyCore.Collections;
-using Brivelin.BrasaVel.Graphics;
-using Brivelin.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyCore.Collections;
+using Torvolio.BrasaVel.Graphics;
+using Torvolio.PrilaZo;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
 	/// Comparer for V2DObjectList's
@@ -315,6 +315,21 @@ namespace Brivelin.CyCore.V2D
 			}
 
 			return list;
+		}
+
+		/// <summary>
+		/// Transforms every object of the list by the matrix.
+		/// </summary>
+		public void Transform(Matrix4 matrix)
+		{
+			if (matrix == null)
+				throw new BaseArgumentNullException("matrix");
+
+			IV2DObjectEnumerator enumerator = this.GetEnumerator();
+			while (enumerator.MoveNext())
+			{
+				enumerator.Current.Transform(matrix);
+			}
 		}
 
 		/// <summary>

@@ -1,14 +1,14 @@
 using System;
 using System.Runtime.Serialization;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyCore.Graphics2D;
+using Torvolio.PrilaZo;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyCore.Graphics2D;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 	[Serializable]
 	public class V2DPoint : V2DObject

@@ -5,16 +5,16 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyGUI.Drawing.CustomHatches;
-using Brivelin.CyCore.Graphics2D;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyGUI.Drawing.CustomHatches;
+using Torvolio.CyCore.Graphics2D;
 
-namespace Brivelin.CyCore.V2D
+namespace Torvolio.CyCore.V2D
 {
 
 	/// <summary>
@@ -957,7 +957,7 @@ namespace Brivelin.CyCore.V2D
 			Brush brush = null;
 			
 			// create the brush for filling
-			if( this.fillProperties.FillStyle == FillStyle.CustomShade )
+			if( this.fillProperties.FillStyle == FillStyle.CustomHatch )
 				DrawCustomHatchPolygon( viewMap, graphics );
 			else
 				brush = this.fillProperties.CreateBrush();
@@ -1256,18 +1256,20 @@ namespace Brivelin.CyCore.V2D
 		/// Gets the line properties.
 		/// </summary>
 		/// <value>The line properties.</value>
-		public LineProperties LineProps
+		public override LineProperties LineProps
 		{
 			get { return this.lineProperties; }
+			set { this.lineProperties = value; }
 		}
 		
 		/// <summary>
 		/// Gets the fill properties.
 		/// </summary>
 		/// <value>The fill properties.</value>
-		public FillProperties FillProps
+		public override FillProperties FillProps
 		{
 			get { return this.fillProperties; }
+			set { this.fillProperties = value; }
 		}
 		
 		#endregion

@@ -5,23 +5,23 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyGUI.Presentation;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Presentation;
 
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
 using Infragistics.Win;
 using Infragistics.Win.UltraWinEditors;
 using Infragistics.Win.Misc;
 
 
-using Brivelin.CyCore.PlugIn;
+using Torvolio.CyCore.PlugIn;
 
 #endregion
 
-namespace Brivelin.CyCore.Views
+namespace Torvolio.CyCore.Views
 {
     //-------------------------------------------------------------
     //	ChooseViewsDlgData
@@ -184,15 +184,15 @@ namespace Brivelin.CyCore.Views
         {
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
             if (Data as ChooseViewsData == null)
             {
-                return UpdateDialogDataResult.NoChange;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             updatingDialogData = true;
-            UpdateDialogDataResult result = updateDialogData ? UpdateDialogDataResult.DataChanged : UpdateDialogDataResult.None;
+            UpdateDialogDataResult result = updateDialogData ? UpdateDialogDataResult.DataValidated : UpdateDialogDataResult.NoOperation;
             updatingDialogData = false;
 
             return result;
@@ -237,7 +237,7 @@ namespace Brivelin.CyCore.Views
             this.m_buttonSelectNone = new System.Windows.Forms.Button();
             this.m_buttonSelectionInvert = new System.Windows.Forms.Button();
             this.m_buttonSelectAll = new System.Windows.Forms.Button();
-            this.m_viewSelectionListBox = new Brivelin.CyCore.Views.ViewSelectionListBox();
+            this.m_viewSelectionListBox = new Torvolio.CyCore.Views.ViewSelectionListBox();
             this.SuspendLayout();
             // 
             // m_buttonSelectNone
@@ -303,7 +303,7 @@ namespace Brivelin.CyCore.Views
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor m_chkConstScale;
         private System.Windows.Forms.ComboBox m_cblScale;
         private System.Windows.Forms.Label m_lblScale;
-        private Brivelin.CyGUI.Controls.NumericEditor m_ctrlNumScale;
+        private Torvolio.CyGUI.Controls.NumericEditor m_ctrlNumScale;
 
         #endregion Data Members
 
@@ -534,7 +534,7 @@ namespace Brivelin.CyCore.Views
             this.m_chkConstScale = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.m_cblScale = new System.Windows.Forms.ComboBox();
             this.m_lblScale = new System.Windows.Forms.Label();
-            this.m_ctrlNumScale = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.m_ctrlNumScale = new Torvolio.CyGUI.Controls.NumericEditor();
             ((System.ComponentModel.ISupportInitialize)(this.groupBox1)).BeginInit();
             this.groupBox1.SuspendLayout();
             ((System.ComponentModel.ISupportInitialize)(this.groupBox2)).BeginInit();

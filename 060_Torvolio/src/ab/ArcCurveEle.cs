@@ -370,7 +370,7 @@ namespace ab
 			{
 				return false;
 			}
-			if (!K.IsOnLine(kfsspl, hspline, dFitTolerance))
+			if (!UsefulFormulas.IsOnLine(kfsspl, hspline, dFitTolerance))
 			{
 				return false;
 			}

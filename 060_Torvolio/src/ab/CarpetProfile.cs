@@ -9,6 +9,7 @@ using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
 using Torvolio.PrilaZo;
 using System;
+using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
 namespace ab
 {

@@ -143,7 +143,7 @@ namespace ab
 			Line2.IntersectLineResult res = mine.IntersectLine(baseTmp, intersectPoint);
 			// Only hits within dFitTolerance of the finite segment count.
 			if ((res != Line2.IntersectLineResult.NoIntersect)
-				&& (K.IsOnLineSegment(intersectPoint, mine.p1, mine.p2, dFitTolerance)))
+				&& (UsefulFormulas.IsOnLineSegment(intersectPoint, mine.p1, mine.p2, dFitTolerance)))
 			{
 				double dx = intersectPoint.x - dStartY;
 				double dy = intersectPoint.y - dZValue;
@@ -159,7 +159,7 @@ namespace ab
 		internal override bool ptlx_ptlyIsOnElement_finite(double ptlx, double ptly, double dFitTolerance, ref double absPos)
 		{
 			Line2 axis = new Line2(dStartY, dZValue, dStartY + (Util.Cos(dBeginAng) * mLenght), dZValue + (Util.Sin(dBeginAng) * mLenght));
-			if (K.IsOnLine(new Vector2(ptlx, ptly), axis, 0.00000001))
+			if (UsefulFormulas.IsOnLine(new Vector2(ptlx, ptly), axis, 0.00000001))
 			{
 				double dx = ptlx - dStartY;
 				double dy = ptly - dZValue;

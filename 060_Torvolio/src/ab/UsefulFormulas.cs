@@ -3,6 +3,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using CyMath = Torvolio.CyMath;
+using Torvolio.CaltaRa.Elements.Stair.StairMath;
 
 namespace ab
 {
@@ -69,7 +70,7 @@ namespace ab
             return angle;
         }
 
-        public static bool MoveParallel(N S1, double dis, ref N S2)
+        public static bool MoveParallel(Line2Dl S1, double dis, ref Line2Dl S2)
         {
             double dx = S1.p2.x - S1.p1.x;
             double dy = S1.p2.y - S1.p1.y;
@@ -78,7 +79,7 @@ namespace ab
             {
                 // Works on a copy so S1 stays unchanged; S2 is only replaced when the line has
                 // length.
-                N S3 = new N(S1);
+                Line2Dl S3 = new Line2Dl(S1);
                 double udy = dy / len;
                 double udx = dx / len;
 
@@ -110,7 +111,7 @@ namespace ab
 
                 double dx1 = dis * udy;
                 double dy1 = dis * -udx;
-                // Unlike the N overload, this one changes l's endpoints in place.
+                // Unlike the Line2Dl overload, this one changes l's endpoints in place.
                 l.p1.x = l.p1.x + dx1;
                 l.p1.y = l.p1.y + dy1;
                 l.p2.x = l.p2.x + dx1;

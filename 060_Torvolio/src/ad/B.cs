@@ -12,14 +12,15 @@ using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.Solids;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
+using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
 namespace ad
 {
-    internal class B
+    internal class RoofTimberSection
     {
         private AECRoofElement roofElement;
 
-        public B(AECRoofElement r)
+        public RoofTimberSection(AECRoofElement r)
         {
             this.roofElement = r;
         }
@@ -78,13 +79,13 @@ namespace ad
             }
         }
 
-        private void AddCollarBeamAxes(TemplateCollarBeam collarBeam, ae.C rafterPairs, ref RayXYZArray collarAxes)
+        private void AddCollarBeamAxes(TemplateCollarBeam collarBeam, ae.RafterPairList rafterPairs, ref RayXYZArray collarAxes)
         {
             eCollarBeamPos collarBeamOpt = this.roofElement.RoofProps.DefaultCrease.CollarBeamOpt;
             double width = collarBeam.Width;
             double upHeight = collarBeam.UpHeight;
             double planeHeight = collarBeam.UpHeight;
-            foreach (ae.c pair in rafterPairs)
+            foreach (ae.RafterPair pair in rafterPairs)
             {
                 // Each side's cut plane comes from its rafters at collar height. When only one
                 // side has a plane, the fallback from the group side is tried first, then a plane
@@ -145,7 +146,7 @@ namespace ad
                     switch (collarBeamOpt)
                     {
                         case eCollarBeamPos.Central:
-                            axis.Tag = new ae.B(plane1, plane2);
+                            axis.Tag = new ae.DormerCutPlaneInfo(plane1, plane2);
                             collarAxes.Add(axis);
                             continue;
                         case eCollarBeamPos.BothSides:
@@ -153,20 +154,20 @@ namespace ad
                                 RayXYZ secondAxis = new RayXYZ(axis);
                                 secondAxis.Org += pair.mPlaneDir * width;
                                 axis.Org -= pair.mPlaneDir * width;
-                                axis.Tag = new ae.B(plane1, plane2);
+                                axis.Tag = new ae.DormerCutPlaneInfo(plane1, plane2);
                                 collarAxes.Add(axis);
-                                secondAxis.Tag = new ae.B(plane1, plane2);
+                                secondAxis.Tag = new ae.DormerCutPlaneInfo(plane1, plane2);
                                 collarAxes.Add(secondAxis);
                                 continue;
                             }
                         case eCollarBeamPos.Left:
                             axis.Org += pair.mPlaneDir * width;
-                            axis.Tag = new ae.B(plane1, plane2);
+                            axis.Tag = new ae.DormerCutPlaneInfo(plane1, plane2);
                             collarAxes.Add(axis);
                             continue;
                     }
                     axis.Org -= pair.mPlaneDir * width;
-                    axis.Tag = new ae.B(plane1, plane2);
+                    axis.Tag = new ae.DormerCutPlaneInfo(plane1, plane2);
                     collarAxes.Add(axis);
                 }
             }
@@ -679,7 +680,7 @@ namespace ad
             }
         }
 
-        private NcNode CreateHipRafter(NcNode parent, CyRoofEdge edge, ae.az sizes)
+        private NcNode CreateHipRafter(NcNode parent, CyRoofEdge edge, ae.DormerRafterAxisBlock sizes)
         {
             try
             {
@@ -752,7 +753,7 @@ namespace ad
             }
         }
 
-        private NcNode CreateValleyRafter(NcNode parent, CyRoofEdge edge, ae.az sizes)
+        private NcNode CreateValleyRafter(NcNode parent, CyRoofEdge edge, ae.DormerRafterAxisBlock sizes)
         {
             try
             {
@@ -1035,7 +1036,7 @@ namespace ad
                 }
                 NcNode ncNode = tree.Root.CreateLogicalNode(ResourceHelper.GetString("strAngleRafter"));
                 // hipSize and valleySize both come from the same property. They are separate
-                // copies, so each ae.az gets its own vector.
+                // copies, so each ae.DormerRafterAxisBlock gets its own vector.
                 Vector2 hipSize = this.roofElement.RoofProps.SizeHipValleyRafter.Clone() as Vector2;
                 Vector2 valleySize = this.roofElement.RoofProps.SizeHipValleyRafter.Clone() as Vector2;
                 NcBaseObjCollection createdNodes = new NcBaseObjCollection();
@@ -1084,7 +1085,7 @@ namespace ad
                                     }
                                     if (valleyEdge != null)
                                     {
-                                        NcNode created = this.CreateValleyRafter(ncNode, valleyEdge, new ae.az(valleySize));
+                                        NcNode created = this.CreateValleyRafter(ncNode, valleyEdge, new ae.DormerRafterAxisBlock(valleySize));
                                         if (created != null)
                                         {
                                             createdNodes.Add(created);
@@ -1099,7 +1100,7 @@ namespace ad
                             case 7:
                                 if (info.IsActive)
                                 {
-                                    NcNode created = this.CreateHipRafter(ncNode, roofEdge, new ae.az(hipSize));
+                                    NcNode created = this.CreateHipRafter(ncNode, roofEdge, new ae.DormerRafterAxisBlock(hipSize));
                                     if (created != null)
                                     {
                                         createdNodes.Add(created);
@@ -1169,7 +1170,7 @@ namespace ad
                 if (roofCrease.IsComponentUsed(RoofComponentType.CentrePurlin) && creaseReference.CurvePoints == null)
                 {
                     TemplatePurlin templatePurlin = new TemplatePurlin(roofCrease, ResourceHelper.GetString("strCommonPurlin"), roofCrease.CentrePurlinHeightBE, kerfHeight, roofElement.MatCentrePurlin);
-                    templatePurlin.Size = new Vector2(roofCrease.GetWoodDimension(RoofComponentType.CentrePurlin, isHeight: false), roofCrease.GetWoodDimension(RoofComponentType.CentrePurlin, isHeight: true));
+                    templatePurlin.Size = new Vector2(roofCrease.GetWoodDimension(RoofComponentType.CentrePurlin, retrieveHeight: false), roofCrease.GetWoodDimension(RoofComponentType.CentrePurlin, retrieveHeight: true));
                     templatePurlin.PlumbDis = kerfHeight;
                     templatePurlinCollection.Add(templatePurlin);
                 }
@@ -1214,7 +1215,7 @@ namespace ad
                 if (roofCrease.IsComponentUsed(RoofComponentType.RidgePurlin) && creaseReference.CurvePoints == null)
                 {
                     TemplatePurlinRidge templatePurlinRidge = new TemplatePurlinRidge(roofCrease, ResourceHelper.GetString("strRidgePurlin"), kerfHeight, roofElement.MatRidgePurlin);
-                    templatePurlinRidge.Size = new Vector2(roofCrease.GetWoodDimension(RoofComponentType.RidgePurlin, isHeight: false), roofCrease.GetWoodDimension(RoofComponentType.RidgePurlin, isHeight: true));
+                    templatePurlinRidge.Size = new Vector2(roofCrease.GetWoodDimension(RoofComponentType.RidgePurlin, retrieveHeight: false), roofCrease.GetWoodDimension(RoofComponentType.RidgePurlin, retrieveHeight: true));
                     if (templatePurlinRidge.ToCreate)
                     {
                         for (int i = 0; i < creaseReference.GetSurfaceCount(); i++)
@@ -1433,7 +1434,7 @@ namespace ad
                                     Vector3 end = matrix.MultPoint(new Vector3(intersections[maxIndex].x, intersections[maxIndex].y, extendedRay.Org.z));
                                     ray.Org = org;
                                     ray.Dir = end - org;
-                                    (ray.Tag as TemplatePurlin).Tag = new ae.b(startEdge, endEdge);
+                                    (ray.Tag as TemplatePurlin).Tag = new ae.DormerEdgeRef(startEdge, endEdge);
                                     this.ExtendPurlinAxis(atStart: true, startEdge, ray);
                                     this.ExtendPurlinAxis(atStart: false, endEdge, ray);
                                     clippedAxes.Add(ray);
@@ -1494,7 +1495,7 @@ namespace ad
                             double after = length - lambda;
                             Vector3 remaining = null;
                             CyRoofEdge cutEdge = null;
-                            ae.b edges = templatePurlin.Tag as ae.b;
+                            ae.DormerEdgeRef edges = templatePurlin.Tag as ae.DormerEdgeRef;
                             if (edges != null)
                             {
                                 if (after > before)
@@ -1599,10 +1600,10 @@ namespace ad
         private void PlaceSawAtEdge(CyRoofEdge edge, NcBaseObjCollection nodes, PlanePN plane, PlanePN secondPlane, double offset)
         {
             RayXYZ axis = null;
-            ae.b edges = null;
+            ae.DormerEdgeRef edges = null;
             foreach (NcNode item in nodes)
             {
-                if (!ae.b.FromNode(item, out axis, out edges))
+                if (!ae.DormerEdgeRef.FromNode(item, out axis, out edges))
                 {
                     continue;
                 }
@@ -1681,7 +1682,7 @@ namespace ad
                     case 1:
                         {
                             RayXYZ baseAxis = null;
-                            ae.b edges = null;
+                            ae.DormerEdgeRef edges = null;
                             Vector3 headNormal = null;
                             Vector3 secondNormal = null;
                             Vector3 secondOffset = null;
@@ -1696,7 +1697,7 @@ namespace ad
                             }
                             foreach (NcNode item in nodes)
                             {
-                                if (!ae.b.FromNode(item, out baseAxis, out edges))
+                                if (!ae.DormerEdgeRef.FromNode(item, out baseAxis, out edges))
                                 {
                                     continue;
                                 }
@@ -1882,8 +1883,8 @@ namespace ad
                     return false;
                 }
                 BBox3 holeBox = hole.GetBBox();
-                double rafterWidth = roofCrease.GetWoodDimension(RoofComponentType.Rafter, isHeight: false);
-                double rafterHeight = roofCrease.GetWoodDimension(RoofComponentType.Rafter, isHeight: true);
+                double rafterWidth = roofCrease.GetWoodDimension(RoofComponentType.Rafter, retrieveHeight: false);
+                double rafterHeight = roofCrease.GetWoodDimension(RoofComponentType.Rafter, retrieveHeight: true);
                 NcNode replacementNode = parent.CreateLogicalNode("replacement");
                 // The logical node takes the crease matrix, so all replacement axes below are in
                 // crease-local coordinates.
@@ -1992,7 +1993,7 @@ namespace ad
                 foreach (RayXYZ ray in replacementAxes.Rays)
                 {
                     Vector3List intersections = new Vector3List();
-                    ae.b edges = null;
+                    ae.DormerEdgeRef edges = null;
                     foreach (RayXYZ surfaceEdge in surfaceEdges.Rays)
                     {
                         Vector3 intersection = RayXYZ.InterSectionTwoLines(ray, surfaceEdge, 1E-08);
@@ -2011,12 +2012,12 @@ namespace ad
                         if (new Poly2(((intersections[0].Tag as RayXYZ).Tag as CyRoofEdge).Info.ParentSurface, Util.AxisType.Z).IsPointInside(new Vector2(ray.Org), true, false))
                         {
                             CyRoofEdge roofEdge = (intersections[0].Tag as RayXYZ).Tag as CyRoofEdge;
-                            edges = new ae.b(null, roofEdge.Info.CrossReference);
+                            edges = new ae.DormerEdgeRef(null, roofEdge.Info.CrossReference);
                             trimmed = new RayXYZ(ray.Org, intersections[0]);
                         }
                         else
                         {
-                            edges = new ae.b(((intersections[0].Tag as RayXYZ).Tag as CyRoofEdge).Info.CrossReference, null);
+                            edges = new ae.DormerEdgeRef(((intersections[0].Tag as RayXYZ).Tag as CyRoofEdge).Info.CrossReference, null);
                             trimmed = new RayXYZ(intersections[0], ray.End);
                         }
                         // Trimming that would leave a piece of 0.3 or less is ignored, and the
@@ -2039,7 +2040,7 @@ namespace ad
                             RayXYZ secondEdgeRay = intersections[1].Tag as RayXYZ;
                             CyRoofEdge firstEdge = firstEdgeRay.Tag as CyRoofEdge;
                             CyRoofEdge secondEdge = secondEdgeRay.Tag as CyRoofEdge;
-                            edges = new ae.b(firstEdge.Info.CrossReference, secondEdge.Info.CrossReference);
+                            edges = new ae.DormerEdgeRef(firstEdge.Info.CrossReference, secondEdge.Info.CrossReference);
                             ray.CopyValuesFrom(trimmed);
                             ray.Tag = edges;
                             trimmedCount++;
@@ -2079,7 +2080,7 @@ namespace ad
                             NcBaseObjCollection edgeBeams = new NcBaseObjCollection();
                             foreach (NcNode item in beams)
                             {
-                                ae.b beamEdges = (item.Tag as RayXYZ).Tag as ae.b;
+                                ae.DormerEdgeRef beamEdges = (item.Tag as RayXYZ).Tag as ae.DormerEdgeRef;
                                 if (beamEdges != null && (crossEdge.Equals((object)beamEdges.mEdgeOnBegin) || crossEdge.Equals((object)beamEdges.mEdgeOnEnd)))
                                 {
                                     bool found = false;
@@ -2127,7 +2128,7 @@ namespace ad
                 }
                 Matrix34 matrix = Matrix34.Invert(roofCrease.GetMatrix());
                 Poly3List surfaces = new Poly3List();
-                ae.e.GetRoofSurfaces(matrix, roofCrease, surfaces);
+                ae.RafterGroup.GetRoofSurfaces(matrix, roofCrease, surfaces);
                 Poly3List holes = new Poly3List();
                 Poly2List replacementPolys = new Poly2List();
                 foreach (Poly3 item in surfaces)
@@ -2274,8 +2275,8 @@ namespace ad
                     return true;
                 }
                 NcBaseObjCollection rafters = new NcBaseObjCollection();
-                double woodWidth = roofCrease.GetWoodDimension(RoofComponentType.Rafter, isHeight: false);
-                double woodHeight = roofCrease.GetWoodDimension(RoofComponentType.Rafter, isHeight: true);
+                double woodWidth = roofCrease.GetWoodDimension(RoofComponentType.Rafter, retrieveHeight: false);
+                double woodHeight = roofCrease.GetWoodDimension(RoofComponentType.Rafter, retrieveHeight: true);
                 if (roofCrease.CreaseReference.CurvePoints == null)
                 {
                     Vector3 slopeDir = roofCrease.GetMatrix().MultNormalNotNormalize(new Vector3(0.0, 1.0, 0.0));
@@ -2398,7 +2399,7 @@ namespace ad
                         }
                         axis.Org.CopyValuesFrom(start);
                         axis.Dir.CopyValuesFrom(end - start);
-                        axis.Tag = new ae.b(startEdge, endEdge);
+                        axis.Tag = new ae.DormerEdgeRef(startEdge, endEdge);
                         ncNode.Tag = axis;
                         axis.Org.Tag = ncNode;
                         rafters.Add(ncNode);
@@ -2412,7 +2413,7 @@ namespace ad
                     NcBaseObjCollection edgeRafters = new NcBaseObjCollection();
                     foreach (NcNode item in rafters)
                     {
-                        ae.b edges = ae.b.FromNode(item);
+                        ae.DormerEdgeRef edges = ae.DormerEdgeRef.FromNode(item);
                         if (edges != null && ((Vector3)roofEdge == (Vector3)edges.mEdgeOnBegin || (Vector3)roofEdge == (Vector3)edges.mEdgeOnEnd))
                         {
                             edgeRafters.Add(item);
@@ -2433,7 +2434,7 @@ namespace ad
         {
             try
             {
-                ae.F rafterGroups = new ae.F();
+                ae.RafterGroupList rafterGroups = new ae.RafterGroupList();
                 RoofSectionList roofSections = roofElement.RoofProps.RoofSections;
                 foreach (RoofSection roofSection in roofSections)
                 {
@@ -2441,14 +2442,14 @@ namespace ad
                     {
                         // Opposite sections are paired once. A third section that matches an
                         // existing pair, and is not its second section, is added as an extension.
-                        ae.e existing = rafterGroups.IsExistObjWithSameSection(roofSection, roofSection.OppositeSection);
+                        ae.RafterGroup existing = rafterGroups.IsExistObjWithSameSection(roofSection, roofSection.OppositeSection);
                         if (existing == null)
                         {
                             rafterGroups.Add(roofSection, roofSection.OppositeSection);
                         }
                         else
                         {
-                            ae.f pairGroup = existing as ae.f;
+                            ae.SectionPairRafterGroup pairGroup = existing as ae.SectionPairRafterGroup;
                             if (pairGroup != null && !roofSection.Equals(pairGroup.mSec2))
                             {
                                 pairGroup.AddExtSection(roofSection);
@@ -2460,30 +2461,30 @@ namespace ad
                 {
                     if (roofSection.OppositeSection == null)
                     {
-                        rafterGroups.Add((ae.e)new ae.E(roofSection));
+                        rafterGroups.Add((ae.RafterGroup)new ae.SectionRafterGroup(roofSection));
                     }
                 }
                 RoofCrease defaultCrease = roofElement.RoofProps.DefaultCrease;
-                ae.C rafterAxes = new ae.C();
+                ae.RafterPairList rafterAxes = new ae.RafterPairList();
                 RayXYZArray collarAxes = new RayXYZArray();
                 TemplateCollarBeam templateCollarBeam = new TemplateCollarBeam();
                 templateCollarBeam.UpHeight = defaultCrease.CollarBeamHeightBE;
-                templateCollarBeam.Height = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, isHeight: true);
-                templateCollarBeam.Width = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, isHeight: false);
+                templateCollarBeam.Height = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, retrieveHeight: true);
+                templateCollarBeam.Width = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, retrieveHeight: false);
                 // Collar beams are derived only from paired groups. Single sections give rafter
                 // axes only.
-                foreach (ae.e item in rafterGroups)
+                foreach (ae.RafterGroup item in rafterGroups)
                 {
-                    if (item is ae.f)
+                    if (item is ae.SectionPairRafterGroup)
                     {
-                        ae.C axes = item.RafterComputeAxisArray();
+                        ae.RafterPairList axes = item.RafterComputeAxisArray();
                         rafterAxes.AddRange(axes);
                         this.AddCollarBeamAxes(templateCollarBeam, axes, ref collarAxes);
                     }
                 }
-                foreach (ae.e item in rafterGroups)
+                foreach (ae.RafterGroup item in rafterGroups)
                 {
-                    if (!(item is ae.f))
+                    if (!(item is ae.SectionPairRafterGroup))
                     {
                         rafterAxes.AddRange(item.RafterComputeAxisArray());
                     }
@@ -2512,7 +2513,7 @@ namespace ad
                         {
                             collarNode.Typ = 10010;
                             collarNode.Tag = axis;
-                            ae.B planes = axis.Tag as ae.B;
+                            ae.DormerCutPlaneInfo planes = axis.Tag as ae.DormerCutPlaneInfo;
                             if (planes != null)
                             {
                                 // The reference points lie half an axis length beyond each end, so

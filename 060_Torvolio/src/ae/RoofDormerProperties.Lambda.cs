@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CaltaRa.Roof.MyMath;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyRoof;
 
@@ -12,7 +11,7 @@ namespace ae
 	/// <summary>
 	/// Shed dormer with gable-end side walls; only the front crease carries a pitch.
 	/// </summary>
-	class RoofDormerPropertiesLambda : ae.aj
+	class RoofDormerPropertiesLambda : DormerBaseCreator
 	{
 		public RoofDormerPropertiesLambda( DormerBaseProperties parent ) : base(parent ) {}
 		public override void CreateSections( double roofOffset )
@@ -21,8 +20,8 @@ namespace ae
 			tempSecFront.Type = RoofSectionType.Hipped;
 			tempSecFront.RoofCreases[ 0 ].Typ = eCreaseTyp.Shed;
 			tempSecFront.RoofCreases[ 0 ].Pitch = Util.DegreesToRadians( 15 );
-			tempSecFront.RoofCreases[ 0 ].Overhang = this.defaultOverhang;
-			tempSecFront.RoofCreases[ 0 ].Height = this.defaultHeightLarge + roofOffset;
+			tempSecFront.RoofCreases[ 0 ].Overhang = defaultOverhang;
+			tempSecFront.RoofCreases[ 0 ].Height = defaultHeightLarge + roofOffset;
 			tempSecFront.RoofCreases[ 0 ].SetComponentUsed( RoofComponentType.CollarBeam, false );
 			// A shed crease has no ridge, so the collar beam is switched off and the purlins are
 			// removed.
@@ -30,11 +29,11 @@ namespace ae
 
 			tempSecLeft = new RoofSection( new Line3( 0, 1, 0, 0, 0, 0 ) );
 			tempSecLeft.Type = RoofSectionType.GableEnd;
-			tempSecLeft.RoofCreases[ 0 ].Overhang = this.defaultOverhang;
+			tempSecLeft.RoofCreases[ 0 ].Overhang = defaultOverhang;
 
 			tempSecRight = new RoofSection( new Line3( mParent.Width, 0, 0, mParent.Width, 1, 0 ) );
 			tempSecRight.Type = RoofSectionType.GableEnd;
-			tempSecRight.RoofCreases[ 0 ].Overhang = this.defaultOverhang;
+			tempSecRight.RoofCreases[ 0 ].Overhang = defaultOverhang;
 
 			this.SetInfPurlinSuppHeight();
 		}

@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CaltaRa.Roof.MyMath;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
@@ -14,7 +13,7 @@ namespace ae
 	/// Shed dormer with trapezoidal wings at 45° and no overhang; the wing heights are recomputed
 	/// when copying to the roof.
 	/// </summary>
-	class RoofDormerPropertiesMu : ae.aj
+	class RoofDormerPropertiesMu : DormerBaseCreator
 	{
 		public RoofDormerPropertiesMu( DormerBaseProperties parent ) : base(parent ) {}
 		public override void CreateSections( double roofOffset )
@@ -23,8 +22,8 @@ namespace ae
 			tempSecFront.Type = RoofSectionType.Hipped;
 			tempSecFront.RoofCreases[ 0 ].Typ = eCreaseTyp.Shed;
 			tempSecFront.RoofCreases[ 0 ].Pitch = Util.DegreesToRadians( 15 );
-			tempSecFront.RoofCreases[ 0 ].Overhang = this.defaultOverhang;
-			tempSecFront.RoofCreases[ 0 ].Height = this.defaultHeightLarge + roofOffset;
+			tempSecFront.RoofCreases[ 0 ].Overhang = defaultOverhang;
+			tempSecFront.RoofCreases[ 0 ].Height = defaultHeightLarge + roofOffset;
 			tempSecFront.RoofCreases[ 0 ].SetComponentUsed( RoofComponentType.CollarBeam, false );
 			tempSecFront.RoofCreases[ 0 ].Purlins.Clear();
 

@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CaltaRa.Roof.MyMath;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyRoof;
 
@@ -12,14 +11,14 @@ namespace ae
 	/// <summary>
 	/// Gable front with triangular wings; the wings have no walls of their own.
 	/// </summary>
-	class RoofDormerPropertiesNu : ae.aj
+	class RoofDormerPropertiesNu : DormerBaseCreator
 	{
 		public RoofDormerPropertiesNu( DormerBaseProperties parent ) : base(parent ) {}
 		public override void CreateSections( double roofOffset )
 		{
 			tempSecFront = new RoofSection( new Line3( 0, 0, 0, mParent.Width, 0, 0 ) );
 			tempSecFront.Type = RoofSectionType.GableEnd;
-			tempSecFront.RoofCreases[ 0 ].Overhang = this.defaultOverhang;
+			tempSecFront.RoofCreases[ 0 ].Overhang = defaultOverhang;
 
 			tempSecLeft = new RoofSection( new Line3( 0, 1, 0, 0, 0, 0 ) );
 			tempSecLeft.Type = RoofSectionType.Hipped;

@@ -13,14 +13,13 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Win32;
 using Torvolio.CyMath;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Editor.GDIValueEdit;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.PlugIn;
 
 using Torvolio.CaltaRa;
 using Torvolio.ZenlaFen;
+using ResourceHelper = Torvolio.ZenlaFen.ResourceHelper;
 
 
 
@@ -92,29 +91,29 @@ namespace Torvolio.ZenlaFen
 		/// Derived from List<KeyValuePair<ToolBase, ToolsData>>,
 		/// to simplify its usage.
 		/// </summary>
-		private class ToolDataCollection : List<KeyValuePair<ToolBase, ToolsData>>
+		private class ToolCategoryEntries : List<KeyValuePair<ToolBase, ToolsData>>
 		{}
 
 		private class CategoryToolMap :
-			List<KeyValuePair<ToolBase, ToolDataCollection>>
+			List<KeyValuePair<ToolBase, ToolCategoryEntries>>
 		{
 			public CategoryToolMap()
 			{
 			}
 		}
 
-		private class ToolMenuEntryList : List<KeyValuePair<ToolBase, MenuEntry>>
+		private class ToolEntryList : List<KeyValuePair<ToolBase, MenuEntry>>
 		{}
 
-		private class MenuNode
+		private class MenuBinding
 		{
 			public Guid menuID;
 			public string menuText;
 			public ToolBase tool;
-			public readonly ToolMenuEntryList toolMenuEntryMap =
-				new ToolMenuEntryList();
+			public readonly ToolEntryList toolMenuEntryMap =
+				new ToolEntryList();
 
-			public MenuNode( 
+			public MenuBinding( 
 				Guid menuID, string menuText, ToolBase tool )
 			{
 				this.menuID = menuID;
@@ -143,7 +142,7 @@ namespace Torvolio.ZenlaFen
 		}
 
 		private class MenuNodeList : 
-			List<MenuNode>
+			List<MenuBinding>
 		{}
 
 		private class NamedToolsDataList : 

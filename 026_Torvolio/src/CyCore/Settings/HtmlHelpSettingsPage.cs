@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using Infragistics.Win.Misc;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyCore.Resources;
 using Torvolio.PrilaZo.Configuration;
@@ -139,14 +138,14 @@ namespace Torvolio.CyCore.Settings {
             // untouched.
             if (this.updatingDialogData)
             {              
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             // Data that is not ToolSettings gives Skipped before the flag is set, so the flag is
             // never left set on that path.
             if ((this.Data as ToolSettings) == null)
             {
-                return UpdateDialogDataResult.Skipped;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             // The flag guards against re-entry until the result is decided; it must be cleared
@@ -156,11 +155,11 @@ namespace Torvolio.CyCore.Settings {
             UpdateDialogDataResult result;
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.Retrieved;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
-                result = UpdateDialogDataResult.Transferred;
+                result = UpdateDialogDataResult.DataValidated;
             }
             
             this.updatingDialogData = false;

@@ -9,7 +9,6 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Environs;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CyAEC2D;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.ViewCategories;

@@ -34,7 +34,7 @@ namespace Torvolio.DalbeNia
 			if (this.copyFoilDialog == null)
 			{
 				this.copyFoilDialog = new FoilTransferData();
-				this.copyFoilDialog.ReadDefaults(new CyDialogDefaultsEventArgs(this.copyFoilDialog));
+				this.copyFoilDialog.ReadDefaults(new CyDialogDefaultsEventArgs(this.copyFoilDialog, false));
 			}
 			ToolsData toolData = new ToolsData(new Guid("{10B2936B-B8B9-45B0-B339-241F221F117F}"));
 			toolData.ToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.Button;

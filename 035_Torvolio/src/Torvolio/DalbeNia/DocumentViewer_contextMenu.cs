@@ -53,12 +53,12 @@ namespace Torvolio.DalbeNia
                 (building.Props).Parent = (object) document;
                 (building.Props).ObjectName = buildingName;
                 propertiesList.Add((building.Props));
-                global::Torvolio.CyGUI.Base.CyListDialog dialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.ResetToDefaults| DialogCreateFlags.Preview)
+                global::Torvolio.CyGUI.Base.CyListDialog dialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.DefaultButton| DialogCreateFlags.Preview3DButton)
                 {
                     CustomizedDialogTitle = ResourceHelper.GetString("strNewBuilding")
                 };
-                (dialog).DataEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
-                (dialog).DefaultsEventHandling = PageEventHandlingType.Shared;
+                (dialog).DataEventHandling = PageEventHandlingType.AllPages;
+                (dialog).DefaultsEventHandling = PageEventHandlingType.EachDataObjectOnce;
                 // Nothing is inserted into the document unless the dialog returns OK. A cancelled
                 // dialog leaves the new building unused.
                 if ((dialog).ShowDialog((tree), (IList)propertiesList) == DialogResult.OK)
@@ -223,7 +223,7 @@ namespace Torvolio.DalbeNia
                 // Keeps the transfer page in step with the level computed above.
                 transferProps.StoryProps.Level = storyProps.Level;
                 propertiesList.Add((transferProps));
-                global::Torvolio.CyGUI.Base.CyListDialog listDialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.ResetToDefaults| DialogCreateFlags.Preview);
+                global::Torvolio.CyGUI.Base.CyListDialog listDialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.DefaultButton| DialogCreateFlags.Preview3DButton);
                 if (above)
                 {
                     listDialog.CustomizedDialogTitle = ResourceHelper.GetString("strNewStoryAbove");
@@ -232,8 +232,8 @@ namespace Torvolio.DalbeNia
                 {
                     listDialog.CustomizedDialogTitle = ResourceHelper.GetString("strNewStoryBelow");
                 }
-                (listDialog).DataEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
-                (listDialog).DefaultsEventHandling = PageEventHandlingType.Shared;
+                (listDialog).DataEventHandling = PageEventHandlingType.AllPages;
+                (listDialog).DefaultsEventHandling = PageEventHandlingType.EachDataObjectOnce;
                 if ((listDialog).ShowDialog((tree), (IList)propertiesList) == DialogResult.OK)
                 {
                     // Refreshes are suspended while the story is added. Afterwards the values

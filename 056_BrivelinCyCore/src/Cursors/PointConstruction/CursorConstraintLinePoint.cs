@@ -1,14 +1,13 @@
-namespace Brivelin.CyCore.Cursors.PointConstruction
+namespace Torvolio.CyCore.Cursors.PointConstruction
 {
     using System.Drawing;
-    using Brivelin.CyMath;
-    using Brivelin.CyMath.Geo2D;
-    using Brivelin.CyCore.Messages;
-    using Brivelin.CyMath.Collections;
-    using Brivelin.CyCore.Tools;
-    using Brivelin.CyCore.Collections;
-    using Brivelin.CyVisu.Public;
-    using Brivelin.CyCore.Tools.PointConstruction;
+    using Torvolio.CyMath;
+    using Torvolio.CyMath.Geo2D;
+    using Torvolio.CyMath.Collections;
+    using Torvolio.CyCore.Tools;
+    using Torvolio.CyCore.Collections;
+    using Torvolio.CyVisu.Public;
+    using Torvolio.CyCore.Tools.PointConstruction;
 
     /// <summary>
     ///<summary>english Cursor Tool Start or End Point of construction Line ></summary>

@@ -1,20 +1,21 @@
-namespace Brivelin.CyCore.Editing.AssignProperties
+namespace Torvolio.CyCore.Editing.AssignProperties
 {
 	using System;
 	using System.Collections;
 	using System.Reflection;
 	using System.Windows.Forms;
 	
-	using Brivelin.CyGUI;
-	using Brivelin.CyGUI.Base;
+	using Torvolio.CyGUI;
+	using Torvolio.CyGUI.Base;
 	
-	using Brivelin.PrilaZo;
-    using Brivelin.PrilaZo.Attributes;
-	using Brivelin.PrilaZo.Xml;
+	using Torvolio.PrilaZo;
+    using Torvolio.PrilaZo.Attributes;
 
-	using Brivelin.CyCore.Collections;
-    using Brivelin.CyCore.Cursors;
-    using Brivelin.CyCore.Tools;
+	using Torvolio.CyCore.Collections;
+    using Torvolio.CyCore.Cursors;
+    using Torvolio.CyCore.Tools;
+    using Application = Torvolio.CyCore.Application;
+    using ResourceHelper = Torvolio.CyCore.ResourceHelper;
 	
 
 	/// <summary>

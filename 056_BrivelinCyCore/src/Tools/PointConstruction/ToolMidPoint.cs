@@ -1,15 +1,14 @@
 using System;
 using System.Windows.Forms;
 
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Cursors.PointConstruction;
-using Brivelin.CyGUI;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.CyPlugIn.Data;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Cursors.PointConstruction;
+using Torvolio.CyGUI;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
 
 
-namespace Brivelin.CyCore.Tools.PointConstruction
+namespace Torvolio.CyCore.Tools.PointConstruction
 {
 	/// <summary>
 	/// Summary description for ToolMidPoint.

@@ -1,17 +1,15 @@
 using System.Windows.Forms;
 
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Cursors.PointConstruction;
-using Brivelin.CyCore.Types;
-using Brivelin.CyGUI;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyPlugIn.Data;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Cursors.PointConstruction;
+using Torvolio.CyGUI;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
 
 
-namespace Brivelin.CyCore.Tools.PointConstruction
+namespace Torvolio.CyCore.Tools.PointConstruction
 {
         /// <summary>
         /// Summary description

@@ -1,12 +1,12 @@
 using System.Windows.Forms;
 
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyGUI;
-using Brivelin.CyMath;
-using Cursor = Brivelin.CyCore.Cursors.Cursor;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyGUI;
+using Torvolio.CyMath;
+using Cursor = Torvolio.CyCore.Cursors.Cursor;
 
 
-namespace Brivelin.CyCore.Tools.PointConstruction
+namespace Torvolio.CyCore.Tools.PointConstruction
 {
         /// <summary>
         /// Summary description for ToolPointCoordinates.
@@ -82,7 +82,7 @@ namespace Brivelin.CyCore.Tools.PointConstruction
 		        if (isRelativ)
 			        coords = tempPoint - coords;
 
-		        EditPointDialog dlg = new EditPointDialog(coords, this);
+		        EditPointDialog dlg = new EditPointDialog(coords);
 
 		        if (isRelativ)
 			        dlg.Title = ResourceHelper.GetString("ToolPointCoordinates.Relativ");

@@ -3,14 +3,13 @@ using System.Resources;
 using System.Runtime.Serialization;
 using System.Security;
 using System.Security.Permissions;
-using Brivelin.CyAEC.Properties;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.PrilaZo.Serialization;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.PrilaZo.Serialization;
 
-namespace Brivelin.CyAEC
+namespace Torvolio.CaltaRa
 {
 	/// <summary>
 	/// Stores common wind load data

@@ -2,25 +2,15 @@ using System;
 using System.Linq;
 using System.Text;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Abstract;
-using Torvolio.CyCore.Aspects;
 using Torvolio.CyCore.Collections;
-using Torvolio.CaltaRa.Dialogs;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Tools;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CyCore.CyBase;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Geom3D;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Resources;
-using Torvolio.CyMath.Matrix;
-using Torvolio.CaltaRa.Commands;
-using Torvolio.CyVisu.Graphics2D;
-using Torvolio.CyMath.Util;
-using Torvolio.CyMath.Service;
+using static Torvolio.CyMath.Util;
 
 namespace Torvolio.CaltaRa {
     #region AEC Initializing Manager Class
@@ -67,8 +57,8 @@ namespace Torvolio.CaltaRa {
 
             // The visibility helper is registered as not visible in the object-type list. Its
             // sub-type names, shutters, lintels and folds, are added by hand right after.
-            Application.RegisterBaseObjectType(objectCategory, typeof(CyAEC.Elements.Openings.AdditionalElementVisibilityHelper), Strings.strAddtionalOpeningElementsProps, false);
-            objectCategory.BaseObjectSubTypes.Add(typeof(CyAEC.Elements.Openings.AdditionalElementVisibilityHelper),
+            Application.RegisterBaseObjectType(objectCategory, typeof(CaltaRa.Elements.Openings.AdditionalElementVisibilityHelper), Strings.strAddtionalOpeningElementsProps, false);
+            objectCategory.BaseObjectSubTypes.Add(typeof(CaltaRa.Elements.Openings.AdditionalElementVisibilityHelper),
                 new string[] { Strings.strShutterPlural, Strings.strLintelPlural, Strings.strFolds, });
 
 
@@ -84,45 +74,45 @@ namespace Torvolio.CaltaRa {
             Application.RegisterBaseObjectType(objectCategoryRoof, typeof(BaseSolarPlant), Strings.strSolarPlantPlural, true);
             objectCategoryRoof.BaseObjectSubTypes.Add(typeof(BaseSolarPlant), new string[] { Strings.strSolarPanelPlural, Strings.strRoofMounting, });
 
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.BEstate), Strings.strEstate, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.BaseTerrain), Strings.strTerrain, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementPath), Strings.strTerrainElementPath, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementBed), Strings.strTerrainElementBed, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementTerrace), Strings.strTerrainElementTerrace, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementWater), Strings.strTerrainElementWater, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.BaseTerrainShaper), Strings.strTerrainShaper, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainFormHeightPoint), Strings.strTerrainFormHeightPointPlural, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainFormHeightLine), Strings.strTerrainFormHeightLinePlural, true);
-            Application.RegisterBasePropertiesObject(new CyAEC.Elements.Terrain.TerrainBorderProperties(typeof(CyAEC.Elements.Terrain.BaseTerrain), 1));
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.BEstate), Strings.strEstate, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.BaseTerrain), Strings.strTerrain, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementPath), Strings.strTerrainElementPath, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementBed), Strings.strTerrainElementBed, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementTerrace), Strings.strTerrainElementTerrace, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementWater), Strings.strTerrainElementWater, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.BaseTerrainShaper), Strings.strTerrainShaper, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainFormHeightPoint), Strings.strTerrainFormHeightPointPlural, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainFormHeightLine), Strings.strTerrainFormHeightLinePlural, true);
+            Application.RegisterBasePropertiesObject(new CaltaRa.Elements.Terrain.TerrainBorderProperties(typeof(CaltaRa.Elements.Terrain.BaseTerrain), 1));
 
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.BaseFence), Strings.strFencePlural, true);
-            Application.RegisterBaseObjectType(strCatTerrain, typeof(CyAEC.Elements.Terrain.OuterWall), Strings.strOuterWallPlural, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.BaseFence), Strings.strFencePlural, true);
+            Application.RegisterBaseObjectType(strCatTerrain, typeof(CaltaRa.Elements.Terrain.OuterWall), Strings.strOuterWallPlural, true);
 
             // room walls
-            Application.RegisterBaseObjectType(strCatConstruction, typeof(CyAEC.Elements.DivideRoomWall), Strings.strDivideRoomWallPlural, true);
+            Application.RegisterBaseObjectType(strCatConstruction, typeof(CaltaRa.Elements.DivideRoomWall), Strings.strDivideRoomWallPlural, true);
 
             // labels
-            Application.RegisterBaseObjectType(strCatLabel, typeof(CyAEC.Model.BRoomText), CyAEC.Resources.Strings.strRoomTextSingular, true);
-            Application.RegisterBaseObjectType(strCatLabel, typeof(CyAEC.Elements.Openings.BSillText), CyAEC.Resources.Strings.strSillTextSingular, true);
-            Application.RegisterBaseObjectType(strCatLabel, typeof(CyAEC.Elements.Stair.BStairText), CyAEC.Resources.Strings.strStairTextSingular, true);
-            Application.RegisterBaseObjectType(strCatLabel, typeof(CyAEC.Elements.Terrain.BHeightPointText), CyAEC.Resources.Strings.strTerrainHeightTextSingular, true);
+            Application.RegisterBaseObjectType(strCatLabel, typeof(CaltaRa.Model.BRoomText), CaltaRa.Resources.Strings.strRoomTextSingular, true);
+            Application.RegisterBaseObjectType(strCatLabel, typeof(CaltaRa.Elements.Openings.BSillText), CaltaRa.Resources.Strings.strSillTextSingular, true);
+            Application.RegisterBaseObjectType(strCatLabel, typeof(CaltaRa.Elements.Stair.BStairText), CaltaRa.Resources.Strings.strStairTextSingular, true);
+            Application.RegisterBaseObjectType(strCatLabel, typeof(CaltaRa.Elements.Terrain.BHeightPointText), CaltaRa.Resources.Strings.strTerrainHeightTextSingular, true);
 
             // The measurement category is looked up with true as the second argument, unlike the
             // other lookups. The result is used without a null check.
             BaseObjectCategory objectCatMeasure = Application.Categories.FindCategoryByName(CyCore.Resources.Strings.strCatMeasurement, true);
-            Application.RegisterBaseObjectType(objectCatMeasure, typeof(CyAEC.Elements.Openings.BOpeningMeasureText), CyAEC.Resources.Strings.strAxialMeasurement, true);
+            Application.RegisterBaseObjectType(objectCatMeasure, typeof(CaltaRa.Elements.Openings.BOpeningMeasureText), CaltaRa.Resources.Strings.strAxialMeasurement, true);
 
-            Application.RegisterBasePropertiesObject(new CyCore.Text.TextProperties(typeof(CyAEC.Elements.BaseOpening), 0));
+            Application.RegisterBasePropertiesObject(new CyCore.Text.TextProperties(typeof(CaltaRa.Elements.BaseOpening), 0));
 
             // -------------------- 3D --------------------------
 
             BaseObjectCategory objectCatGraphics3D = Application.Categories.FindCategoryByType(typeof(CyCore.Graphics3D.BMeshObject));
             // The 3D types are registered only when a category already exists for BMeshObject.
             if (objectCatGraphics3D != null) {
-                Application.RegisterBaseObjectType(objectCatGraphics3D, typeof(CyAEC.Elements.BaseSolidConstruction), CyAEC.Resources.Strings.strSolidConstructionPlural, true);
-                Application.RegisterBaseObjectType(objectCatGraphics3D, typeof(CyAEC.Elements.BaseSolidSubtraction), CyAEC.Resources.Strings.strSolidSubtractionPlural, true);
+                Application.RegisterBaseObjectType(objectCatGraphics3D, typeof(CaltaRa.Elements.BaseSolidConstruction), CaltaRa.Resources.Strings.strSolidConstructionPlural, true);
+                Application.RegisterBaseObjectType(objectCatGraphics3D, typeof(CaltaRa.Elements.BaseSolidSubtraction), CaltaRa.Resources.Strings.strSolidSubtractionPlural, true);
                 
-                Application.RegisterBaseObjectType(objectCatGraphics3D, typeof(CyAEC.Elements.BaseRailing), CyAEC.Resources.Strings.strHandrailPlural, true);
+                Application.RegisterBaseObjectType(objectCatGraphics3D, typeof(CaltaRa.Elements.BaseRailing), CaltaRa.Resources.Strings.strHandrailPlural, true);
             }
 
             // Static types are registered after their base object types. The category names match
@@ -140,29 +130,29 @@ namespace Torvolio.CaltaRa {
             RegisterStaticType(true, strCatFinishings, typeof(BaseWindow), Strings.strWindowPlural);
             RegisterStaticType(true, strCatFinishings, typeof(BaseWindowConstruction), Strings.strWindowConstructionPlural);
             RegisterStaticType(true, strCatFinishings, typeof(BaseDoor), Strings.strDoorPlural);
-            RegisterStaticType(true, strCatFinishings, typeof(CyAEC.Elements.BaseInternalCladding), CyAEC.Resources.Strings.strInternalCladding);
+            RegisterStaticType(true, strCatFinishings, typeof(CaltaRa.Elements.BaseInternalCladding), CaltaRa.Resources.Strings.strInternalCladding);
 
-            RegisterStaticType(true, strCatTerrain, typeof(CyAEC.Elements.Terrain.BaseTerrain), Strings.strTerrain);
-            RegisterStaticType(true, strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementPath), Strings.strTerrainElementPath);
-            RegisterStaticType(true, strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementBed), Strings.strTerrainElementBed);
-            RegisterStaticType(true, strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementTerrace), Strings.strTerrainElementTerrace);
-            RegisterStaticType(true, strCatTerrain, typeof(CyAEC.Elements.Terrain.TerrainElementWater), Strings.strTerrainElementWater);
-            RegisterStaticType(true, strCatTerrain, typeof(CyAEC.Elements.Terrain.BEstate), Strings.strEstate);
+            RegisterStaticType(true, strCatTerrain, typeof(CaltaRa.Elements.Terrain.BaseTerrain), Strings.strTerrain);
+            RegisterStaticType(true, strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementPath), Strings.strTerrainElementPath);
+            RegisterStaticType(true, strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementBed), Strings.strTerrainElementBed);
+            RegisterStaticType(true, strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementTerrace), Strings.strTerrainElementTerrace);
+            RegisterStaticType(true, strCatTerrain, typeof(CaltaRa.Elements.Terrain.TerrainElementWater), Strings.strTerrainElementWater);
+            RegisterStaticType(true, strCatTerrain, typeof(CaltaRa.Elements.Terrain.BEstate), Strings.strEstate);
 
-            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CyAEC.Elements.BaseRoof), CyAEC.Resources.Strings.strRoofPlural);
-            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CyAEC.Elements.BaseDormer), CyAEC.Resources.Strings.strDormerPlural);
-            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CyAEC.Elements.BaseRoofWindow), Strings.strRoofWindowPlural);
-            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CyAEC.Elements.BaseSolarPanel), Strings.strSolarPanelPlural);
+            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CaltaRa.Elements.BaseRoof), CaltaRa.Resources.Strings.strRoofPlural);
+            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CaltaRa.Elements.BaseDormer), CaltaRa.Resources.Strings.strDormerPlural);
+            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CaltaRa.Elements.BaseRoofWindow), Strings.strRoofWindowPlural);
+            RegisterStaticType(true, objectCategoryRoof.Name, typeof(CaltaRa.Elements.BaseSolarPanel), Strings.strSolarPanelPlural);
 
             if (objectCatGraphics3D != null) {
                 if (objectCatGraphics3D.BaseObjectTypes.ContainsKey(typeof(CyCore.Graphics3D.BMeshObject))) {
                     RegisterStaticType(false, objectCatGraphics3D.Name, typeof(CyCore.Graphics3D.BMeshObject), objectCatGraphics3D.BaseObjectTypes.GetByKey(typeof(CyCore.Graphics3D.BMeshObject)));
                 }
-                RegisterStaticType(false, objectCatGraphics3D.Name, typeof(CyAEC.Elements.BaseSolidConstruction), CyAEC.Resources.Strings.strSolidConstructionPlural);
+                RegisterStaticType(false, objectCatGraphics3D.Name, typeof(CaltaRa.Elements.BaseSolidConstruction), CaltaRa.Resources.Strings.strSolidConstructionPlural);
             }
 
             // measure
-            Application.RegisterBaseObjectType(objectCatMeasure, typeof(CyAEC.MultiMeasurement.BMeasureMultiAEC), CyAEC.Resources.Strings.strFullMeasurementSingular, true);
+            Application.RegisterBaseObjectType(objectCatMeasure, typeof(CaltaRa.MultiMeasurement.BMeasureMultiAEC), CaltaRa.Resources.Strings.strFullMeasurementSingular, true);
 
             // The 2D graphics category is assumed to exist. Its result is dereferenced on a later
             // line without a null check.
@@ -187,7 +177,7 @@ namespace Torvolio.CaltaRa {
         #region UpdateFunctions
 
 
-        public static CyAEC.Model.BEnvironment GetEnvironment(CyCore.Document doc) {
+        public static CaltaRa.Model.BEnvironment GetEnvironment(CyCore.Document doc) {
             if (doc == null)
                 return null;
 
@@ -199,8 +189,8 @@ namespace Torvolio.CaltaRa {
                 if (foil != null && foil.Name == AECModelNode.InternalAECFoilName) {
                     foreach (IBaseObject child in foil.BaseObjectList) {
                         BaseObject env = child as BaseObject;
-                        if (env is CyAEC.Model.BEnvironment)
-                            return env as CyAEC.Model.BEnvironment;
+                        if (env is CaltaRa.Model.BEnvironment)
+                            return env as CaltaRa.Model.BEnvironment;
                     }
                 }
 
@@ -210,7 +200,7 @@ namespace Torvolio.CaltaRa {
         }
 
         public static double GetHeightFromFoil(Document doc, CyCore.BFoil foil) {
-            CyAEC.Model.BEnvironment env = GetEnvironment(doc);
+            CaltaRa.Model.BEnvironment env = GetEnvironment(doc);
 
             // When there is no environment, or the foil is in no story, the same fallback of 2.8
             // is returned. Callers cannot tell the fallback apart from a story that really is 2.8
@@ -218,8 +208,8 @@ namespace Torvolio.CaltaRa {
             if (env == null)
                 return 2.8;
 
-            foreach (CyAEC.Model.BBuilding building in env.Buildings) {
-                foreach (CyAEC.Model.BStory story in building.Stories) {
+            foreach (CaltaRa.Model.BBuilding building in env.Buildings) {
+                foreach (CaltaRa.Model.BStory story in building.Stories) {
                     // Only foils that sit directly in a story's foil list match here. A foil
                     // nested deeper returns the fallback height, unlike GetStoryFromFoil(Document,
                     // BFoil), which searches recursively.
@@ -240,17 +230,17 @@ namespace Torvolio.CaltaRa {
         /// returns true if the opening is bigger than the story, in that case --- by the baustoffbaukasten algorithm ---
         /// the opening should only be visible on the first story (the one with the bottom point of the opening in it)
         /// </summary>
-        public static bool OpeningOverlapsStory(CyAEC.Elements.BaseOpening opening, CyCore.BFoil foil) {
+        public static bool OpeningOverlapsStory(CaltaRa.Elements.BaseOpening opening, CyCore.BFoil foil) {
 
             if (opening == null || opening.Document == null)
                 return false;
 
-            CyAEC.Model.BStory inquiredStory = GetStoryFromFoil(opening.Document, foil);
+            CaltaRa.Model.BStory inquiredStory = GetStoryFromFoil(opening.Document, foil);
 
             if (inquiredStory == null)
                 return false;
 
-            CyAEC.Model.BStory bottomStory = GetStoryFromFoil(opening.Document, opening.Foil);
+            CaltaRa.Model.BStory bottomStory = GetStoryFromFoil(opening.Document, opening.Foil);
 
             if (bottomStory == null)
                 bottomStory = inquiredStory;
@@ -279,7 +269,7 @@ namespace Torvolio.CaltaRa {
             return openingCeiling > inquiredStory.Level + inquiredStory.Height;
         }
 
-        public static bool OpeningHitsWall(CyAEC.Elements.BaseOpening opening, CyAEC.Elements.BaseWall wall) {
+        public static bool OpeningHitsWall(CaltaRa.Elements.BaseOpening opening, CaltaRa.Elements.BaseWall wall) {
             if (opening == null || wall == null)
                 return false;
 
@@ -313,12 +303,12 @@ namespace Torvolio.CaltaRa {
         /// this queries if any foil being part of a story (being part of the building being part of the environment) is or contains this foil.
         /// </summary>
         public static BStory GetStoryFromFoil(Document doc, CyCore.BFoil foil) {
-            CyAEC.Model.BEnvironment env = GetEnvironment(doc);
+            CaltaRa.Model.BEnvironment env = GetEnvironment(doc);
             if (env == null)
                 return null;
 
-            foreach (CyAEC.Model.BBuilding building in env.Buildings) {
-                foreach (CyAEC.Model.BStory story in building.Stories) {
+            foreach (CaltaRa.Model.BBuilding building in env.Buildings) {
+                foreach (CaltaRa.Model.BStory story in building.Stories) {
                     // The first story in building order whose foil tree holds the foil wins. If
                     // more than one story holds it, the later ones are never reached.
                     if (foilInList(story.Foils.BaseObjectList, foil))
@@ -355,12 +345,12 @@ namespace Torvolio.CaltaRa {
         /// for getting the real story, use the method with the foil...
         /// </summary>        
         public static BStory GetStoryFromFoil(Document doc, Guid foilGuid) {
-            CyAEC.Model.BEnvironment env = GetEnvironment(doc);
+            CaltaRa.Model.BEnvironment env = GetEnvironment(doc);
             if (env == null)
                 return null;
 
-            foreach (CyAEC.Model.BBuilding building in env.Buildings) {
-                foreach (CyAEC.Model.BStory story in building.Stories) {
+            foreach (CaltaRa.Model.BBuilding building in env.Buildings) {
+                foreach (CaltaRa.Model.BStory story in building.Stories) {
                     // Only direct child foils are compared, and the comparison is by ObjectGuid,
                     // so this overload does not find a foil nested inside a story foil.
                     foreach (IBaseObject child in story.Foils.BaseObjectList) {
@@ -378,7 +368,7 @@ namespace Torvolio.CaltaRa {
         /// <summary>
         /// called when a dormer has been changed - does NOT work the other way round!
         /// </summary>        
-        public static void UpdateDormer(CyAEC.Elements.BaseDormer dormer) {
+        public static void UpdateDormer(CaltaRa.Elements.BaseDormer dormer) {
             if (dormer == null)
                 return;
 
@@ -440,12 +430,12 @@ namespace Torvolio.CaltaRa {
                 // restores the Rectiver state.
                 RebuildWalls(args, null);
 
-                CyAEC.Model.BTerrain terrain = args.Environment.Terrain;
+                CaltaRa.Model.BTerrain terrain = args.Environment.Terrain;
 
                 if (terrain == null)
                     return;
 
-                CyAEC.Elements.Terrain.BaseTerrain terrainObj = terrain.TerrainObject;
+                CaltaRa.Elements.Terrain.BaseTerrain terrainObj = terrain.TerrainObject;
 
                 if (terrainObj == null)
                     return;
@@ -463,7 +453,7 @@ namespace Torvolio.CaltaRa {
         /// <param name="wall">wall to update</param>
         /// <param name="transformed">true: rebuild all geocalcpoints</param>
         /// <param name="reactive">true: suspended recalc/refresh</param>
-        public static void UpdateOneWall(CyAEC.Elements.BaseWall wall, bool transformed, bool reactive) {
+        public static void UpdateOneWall(CaltaRa.Elements.BaseWall wall, bool transformed, bool reactive) {
             if (wall == null)
                 return;
 
@@ -475,7 +465,7 @@ namespace Torvolio.CaltaRa {
             UpdateSetIntersections(args, wall, transformed, reactive);
         }
 
-        public static void UpdateOneWall(CyAEC.Elements.BaseWall wall, bool reactive) {
+        public static void UpdateOneWall(CaltaRa.Elements.BaseWall wall, bool reactive) {
             UpdateOneWall(wall, false, reactive);
         }
 
@@ -484,13 +474,13 @@ namespace Torvolio.CaltaRa {
         /// Only event kinds that add, delete, update or move an element are handled here. Every
         /// other kind is ignored.
         /// </summary>
-        public static void UpdateIntersection(CyAEC.Elements.AECElement element, CyCore.BaseObjectEventDescription reason, bool reactive) {
+        public static void UpdateIntersection(CaltaRa.Elements.AECElement element, CyCore.BaseObjectEventDescription reason, bool reactive) {
             Document doc = element.Document;
 
             if (doc == null)
                 return;
 
-            CyAEC.Model.BEnvironment environmemt = GetEnvironment(doc);
+            CaltaRa.Model.BEnvironment environmemt = GetEnvironment(doc);
 
             if (environmemt == null)
                 return;
@@ -523,7 +513,7 @@ namespace Torvolio.CaltaRa {
 
         #region InsertRemoveFunctions
 
-        public static void InsertElement(CyAEC.Elements.AECElement element) {
+        public static void InsertElement(CaltaRa.Elements.AECElement element) {
 
             if (element == null || !element.IsHandledByAECManagerIntersection())
                 return;
@@ -538,15 +528,15 @@ namespace Torvolio.CaltaRa {
             try {
                 // Terrain elements and shapers are inserted as terrain first. This is not part of
                 // the else-if chain below, so one element can be handled by both.
-                if (element is BaseTerrainElement || element is CyAEC.Elements.Terrain.BaseTerrainShaper)
+                if (element is BaseTerrainElement || element is CaltaRa.Elements.Terrain.BaseTerrainShaper)
                     InsertTerrainElement(args.Environment, element);
 
                 // Bearers and strip foundations derive from BaseWall but have their own insert
                 // paths, so they are kept out of the plain wall branch.
                 if (element is BaseWall && !(element is BaseBearer) && !(element is BaseStripFoundation))
                     InsertWall(args, element as BaseWall, true);
-                else if (element is CyAEC.Elements.Roof.AECRoofElement)
-                    InsertRoofElement(args, element as CyAEC.Elements.Roof.AECRoofElement);
+                else if (element is CaltaRa.Elements.Roof.AECRoofElement)
+                    InsertRoofElement(args, element as CaltaRa.Elements.Roof.AECRoofElement);
                 else if (element is BaseOpening)
                     InsertOpening(args, element as BaseOpening);
                 else if (element is BaseCeiling)
@@ -571,7 +561,7 @@ namespace Torvolio.CaltaRa {
             }
         }
 
-        public static void RemoveElement(CyAEC.Elements.AECElement element, CyCore.BFoil foil) {
+        public static void RemoveElement(CaltaRa.Elements.AECElement element, CyCore.BFoil foil) {
             if (element == null || !element.IsHandledByAECManagerIntersection())
                 return;
 
@@ -599,7 +589,7 @@ namespace Torvolio.CaltaRa {
                     RemoveChimney(args, element as BaseChimney);
                 else if (element is BaseSupport)
                     RemoveSupport(args, element as BaseSupport, foil);
-                else if (element is BaseTerrainElement || element is CyAEC.Elements.Terrain.BaseTerrainShaper)
+                else if (element is BaseTerrainElement || element is CaltaRa.Elements.Terrain.BaseTerrainShaper)
                     RemoveTerrainElement(args.Environment, element);
                 else if (element is BaseFoundation)
                     RemoveFoundation(args, element as BaseFoundation, foil, true);

@@ -3,17 +3,13 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Rooms;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Forms;
 using Torvolio.CaltaRa.Mirror;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Resources;
-using Torvolio.CyCatalog.CWHelpers;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Loader;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.UndoRedo;
@@ -624,7 +620,7 @@ namespace Torvolio.CaltaRa
         {
             if (view.ViewMap.ViewMan is ViewManTopView)
             {
-                MultiMeasure.CreateFullMeasurement(view, Application.ActiveFoil, 0.0, null, null, false);
+                MultiMeasurement.BMeasureMulti.CreateMultiMeasure(view, Application.ActiveFoil, 0.0, null, null, false);
                 return;
             }
             MessageBox.Show(Strings.strMultiMeasureTopViewOnly, Strings.strMultiMeasure);
@@ -632,7 +628,7 @@ namespace Torvolio.CaltaRa
 
         public static void OnFullMeasurementOneWallClick(IView view)
         {
-            var tool = new ToolMultiMeasureOneWallStart(Application.ActiveDocument, Application.ActiveFoil, ResourceHelper.GetString("strWall"));
+            var tool = new MultiMeasurement.MultiFullMeasureTool(Application.ActiveDocument, Application.ActiveFoil, ResourceHelper.GetString("strWall"));
             Application.ActiveDocument.ToolStack.Push(tool, true);
         }
 
@@ -740,7 +736,7 @@ namespace Torvolio.CaltaRa
 
         public static void CreateFullMeasurementOneWall(IView view, BFoil foil, double dst, BaseWall wall, Line2 segment, bool isLeft)
         {
-            MultiMeasure.CreateFullMeasurement(view, foil, dst, wall, segment, isLeft);
+            MultiMeasurement.BMeasureMulti.CreateMultiMeasure(view, foil, dst, wall, segment, isLeft);
         }
 
         /// <summary>

@@ -260,7 +260,7 @@ public sealed partial class AECManager
                 var baseWall = (BaseWall)baseObject;
                 baseObjectCollList.Add((IBaseObject)baseWall);
             }
-            AECManager.hq(arg, baseObjectCollList, ObjectSearchScope.Document, (AECElement)null);
+            AECManager.UpdateIntersection(arg, baseObjectCollList, ObjectSearchScope.Document, (AECElement)null);
         }
     }
     private static void HandleOpeningRemoved(UpdateIntersectionArgs arg, BaseOpening trg)
@@ -268,7 +268,7 @@ public sealed partial class AECManager
         var environment=arg.Environment;
         if (trg.Parent is BaseRoof)
         {
-            AECManager.hh(arg);
+            AECManager.ClipInternalCladding(arg);
         }
         else
         {
@@ -283,7 +283,7 @@ public sealed partial class AECManager
                 var baseWall = (BaseWall)baseObject;
                 baseObjectCollList.Add((IBaseObject)baseWall);
             }
-            AECManager.hq(arg, baseObjectCollList, ObjectSearchScope.Document, (AECElement)null);
+            AECManager.UpdateIntersection(arg, baseObjectCollList, ObjectSearchScope.Document, (AECElement)null);
         }
     }
     private static void HandleOpeningChanged(UpdateIntersectionArgs arg, BaseOpening opening)
@@ -292,7 +292,7 @@ public sealed partial class AECManager
         // wall and the matching walls on the adjacent story are clipped again.
         if (opening.Parent is BaseRoof)
         {
-            AECManager.hh(arg);
+            AECManager.ClipInternalCladding(arg);
         }
         else
         {
@@ -316,7 +316,7 @@ public sealed partial class AECManager
                     baseObjectCollList.Add((IBaseObject)baseWall);
                 }
             }
-            var objectsBK=AECManager.gi(arg.Environment, ObjectSearchScope.CurrentBuilding, (BStory)null, true);
+            var objectsBK=AECManager.PrivGetCeilingsCollList(arg.Environment, ObjectSearchScope.CurrentBuilding, (BStory)null, true);
             var objectsEx=arg.Environment.GetObjects(ObjectSearchScope.Document, (BaseObject)null, typeof (BaseRoof), true);
             AECManager.ClipWalls(arg, baseObjectCollList, objectsBK, objectsEx, true);
         }
@@ -444,7 +444,7 @@ public sealed partial class AECManager
                                     }
                                     else
                                     {
-                                        var roofSolid = AECManager.Lb(environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
+                                        var roofSolid = AECManager.PrivGetRoofSolidFromActiveFoil(environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
                                         if (roofSolid!=null)
                                         {
                                             var bounds1 = wall.HullSolid.GetBounds();
@@ -513,10 +513,10 @@ public sealed partial class AECManager
             foreach (IBaseObject roofObject in roofs)
             {
                 var roof = (BaseRoof)roofObject;
-                solidCollList1.Add(AECManager.Lb(environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
-                solidCollList2.Add(AECManager.Lb(environment, roof, eRoofSolidTyp.AboveRaftersCladding, true, false, false));
-                solidCollList3.Add(AECManager.Lb(environment, roof, eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, false, true, false));
-                solidCollList4.Add(AECManager.Lb(environment, roof, eRoofSolidTyp.AboveConstructionLayer, false, false, false));
+                solidCollList1.Add(AECManager.PrivGetRoofSolidFromActiveFoil(environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
+                solidCollList2.Add(AECManager.PrivGetRoofSolidFromActiveFoil(environment, roof, eRoofSolidTyp.AboveRaftersCladding, true, false, false));
+                solidCollList3.Add(AECManager.PrivGetRoofSolidFromActiveFoil(environment, roof, eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, false, true, false));
+                solidCollList4.Add(AECManager.PrivGetRoofSolidFromActiveFoil(environment, roof, eRoofSolidTyp.AboveConstructionLayer, false, false, false));
             }
         }
         foreach (IBaseObject wall1 in wallsToClip)
@@ -665,14 +665,14 @@ public sealed partial class AECManager
         {
             return;
         }
-        var objectsBK1=AECManager.gi(environment, ObjectSearchScope.GivenObject, story, false);
+        var objectsBK1=AECManager.PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, story, false);
         var objectsEx=environment.GetObjects(ObjectSearchScope.Document, (BaseObject)null, typeof (BaseRoof), true);
         AECManager.CollectWallsToClip(environment, ObjectSearchScope.GivenObject, (BaseObject)story, AECManager.ClipObjectType.Ceiling, objectsBK1, wallsIntersected);
         AECManager.CollectWallsToClip(environment, ObjectSearchScope.GivenObject, (BaseObject)story, AECManager.ClipObjectType.Roof, objectsEx, wallsIntersected);
         AECManager.ClipWalls(arg, wallsIntersected, objectsBK1, objectsEx, false);
         var objectsBK2=environment.GetObjects(ObjectSearchScope.GivenObject, (BaseObject)story, typeof (BaseFloor));
-        AECManager.go(arg, objectsBK2, (BaseObjectCollList)null, (BaseObjectCollList)null, (BaseObjectCollList)null, (BaseObjectCollList)null, false, false);
-        AECManager.gj(arg, objectsBK1, (BaseObjectCollList)null, objectsEx, (BaseObjectCollList)null, false);
+        AECManager.UpdateCeilingIntersection(arg, objectsBK2, (BaseObjectCollList)null, (BaseObjectCollList)null, (BaseObjectCollList)null, (BaseObjectCollList)null, false, false);
+        AECManager.PrivUpdateCeilingIntersections(arg, objectsBK1, (BaseObjectCollList)null, objectsEx, (BaseObjectCollList)null, false);
     }
     private static void AddWallIntersections(UpdateIntersectionArgs arg, BaseWall wall, bool doInternals)
     {
@@ -747,13 +747,13 @@ public sealed partial class AECManager
         {
             return;
         }
-        var objectsBK1=AECManager.gi(environment, ObjectSearchScope.GivenObject, storyFromFoil, true);
+        var objectsBK1=AECManager.PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, storyFromFoil, true);
         var objectsEx1=environment.GetObjects(ObjectSearchScope.Document, (BaseObject)null, typeof (BaseRoof), true);
         AECManager.CollectWallsToClip(environment, ObjectSearchScope.GivenObject, (BaseObject)storyFromFoil, AECManager.ClipObjectType.Ceiling, objectsBK1, objectsEx);
         AECManager.CollectWallsToClip(environment, ObjectSearchScope.GivenObject, (BaseObject)storyFromFoil, AECManager.ClipObjectType.Roof, objectsEx1, objectsEx);
         AECManager.ClipWalls(arg, objectsEx, objectsBK1, objectsEx1, true);
         var objectsBK2=environment.GetObjects(ObjectSearchScope.GivenObject, (BaseObject)storyFromFoil, typeof (BaseFloor));
-        AECManager.go(arg, objectsBK2, (BaseObjectCollList)null, (BaseObjectCollList)null, (BaseObjectCollList)null, objectsEx1, true, true);
+        AECManager.UpdateCeilingIntersection(arg, objectsBK2, (BaseObjectCollList)null, (BaseObjectCollList)null, (BaseObjectCollList)null, objectsEx1, true, true);
     }
     private static void RemoveWallIntersections(UpdateIntersectionArgs arg, BaseWall wall, BFoil foil)
     {

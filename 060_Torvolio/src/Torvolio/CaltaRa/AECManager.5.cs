@@ -44,11 +44,11 @@ namespace Torvolio.CaltaRa
 				{
 					BaseObjectCollList walls = new BaseObjectCollList();
 					walls.Add(wall as IBaseObject);
-					BaseObjectCollList ceilings = gi(environment, ObjectSearchScope.GivenObject, wall.ParentStory, true);
+					BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, wall.ParentStory, true);
 					BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-					fe(args, walls, ceilings, roofs, true);
-					BaseObjectCollList floors = gn(environment, ObjectSearchScope.GivenObject, wall.ParentStory, ClipObjectType.Wall, walls);
-					go(args, floors, null, null, null, null, false, true);
+					ClipWalls(args, walls, ceilings, roofs, true);
+					BaseObjectCollList floors = GetAndUpdateClipFloors(environment, ObjectSearchScope.GivenObject, wall.ParentStory, ClipObjectType.Wall, walls);
+					UpdateCeilingIntersection(args, floors, null, null, null, null, false, true);
 				}
 			}
 			else
@@ -69,7 +69,7 @@ namespace Torvolio.CaltaRa
 				wall.Reset();
 				WallIntersector.RemoveOneWallEx(wall, foil, story, updateNeighbours, affected);
 				WallIntersector.AddOneWall(wall, foil, IntersectionMode.Always, false, true, affected, true);
-				fd(wallSides, affected);
+				fj(wallSides, affected);
 				if (rebuildRooms)
 				{
 					// If DeleteWall returned nothing, sides 0 and 2 of the wall are used as the
@@ -96,22 +96,22 @@ namespace Torvolio.CaltaRa
 				// sure its segments and clipping are refreshed.
 				if (!affected.Contains(wall)) affected.Add(wall);
 				if (!(wall is BaseBearer)) {
-					he(environment, affected);
+					UpdateRoomFloors(environment, affected);
 					story.UpdateCeiling(true);
 				}
 				// Every entry in affected must be a BaseWall here, or the cast throws.
 				foreach (IBaseObject item in affected) ((BaseWall)item).UpdateInnerSegmentData();
 				if (ep)
 				{
-					BaseObjectCollList ceilings = gi(environment, ObjectSearchScope.GivenObject, story, true);
+					BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, story, true);
 					BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
 					// The ceilings and roofs are collected again for the whole story, so objects
 					// they touch are also rebuilt, not only the moved wall.
-					LA(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, ceilings, affected);
-					LA(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Roof, roofs, affected);
-					fe(args, affected, ceilings, roofs, true);
+					CollectWallsToClip(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, ceilings, affected);
+					CollectWallsToClip(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Roof, roofs, affected);
+					ClipWalls(args, affected, ceilings, roofs, true);
 					BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFloor));
-					go(args, floors, null, null, null, null, false, true);
+					UpdateCeilingIntersection(args, floors, null, null, null, null, false, true);
 				}
 				if (environment.Terrain.TerrainObject != null)
 				{
@@ -177,7 +177,7 @@ namespace Torvolio.CaltaRa
 							{
 								// A foundation that is already clipped is re-added without
 								// testing, so a previous clip is always redone.
-								if (foundation.isClipped) La(result, foundation);
+								if (foundation.isClipped) AddUnique(result, foundation);
 								else
 								{
 									foreach (IBaseObject roofItem in clipObjects)
@@ -191,7 +191,7 @@ namespace Torvolio.CaltaRa
 											// added, with no solid test.
 											if (foundation.IsDormerWall)
 											{
-												La(result, foundation);
+												AddUnique(result, foundation);
 											}
 											else
 											{
@@ -203,7 +203,7 @@ namespace Torvolio.CaltaRa
 													// This is only a bounding-box test, so foundations
 													// may be added whose solids do not actually touch
 													// the roof.
-													if (foundationBounds.IntersectsBounds(roofBounds)) La(result, foundation);
+													if (foundationBounds.IntersectsBounds(roofBounds)) AddUnique(result, foundation);
 													// Each roof solid is built per foundation and
 													// disposed here. An exception before this line skips
 													// the dispose.
@@ -216,7 +216,7 @@ namespace Torvolio.CaltaRa
 							}
 							catch
 							{
-								La(result, foundation);
+								AddUnique(result, foundation);
 							}
 						}
 					}
@@ -231,7 +231,7 @@ namespace Torvolio.CaltaRa
 							// Ceilings count only on the foundation's own story, and only when
 							// some point of the intersected top view lies inside the ceiling
 							// contour.
-							if (GetStoryFromFoil(ceiling.Document, ceiling.Foil) == foundation.ParentStory && ceiling.Contour.IsAnyPointInside(foundation.TopViewEdgesIntersected)) La(result, foundation);
+							if (GetStoryFromFoil(ceiling.Document, ceiling.Foil) == foundation.ParentStory && ceiling.Contour.IsAnyPointInside(foundation.TopViewEdgesIntersected)) AddUnique(result, foundation);
 						}
 					}
 					break;
@@ -366,13 +366,13 @@ namespace Torvolio.CaltaRa
 			}
 			if (ep)
 			{
-				BaseObjectCollList ceilings = gi(environment, ObjectSearchScope.GivenObject, story, true);
+				BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, story, true);
 				BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-				LA(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, ceilings, affected);
-				LA(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Roof, roofs, affected);
-				fe(args, affected, ceilings, roofs, true);
+				CollectWallsToClip(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, ceilings, affected);
+				CollectWallsToClip(environment, ObjectSearchScope.GivenObject, story, ClipObjectType.Roof, roofs, affected);
+				ClipWalls(args, affected, ceilings, roofs, true);
 				BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFloor));
-				go(args, floors, null, null, null, roofs, true, true);
+				UpdateCeilingIntersection(args, floors, null, null, null, roofs, true, true);
 			}
 			// After a removal the terrain is always rebuilt, with no level check.
 			if (environment.Terrain.TerrainObject != null) environment.Terrain.TerrainObject.Rebuild(false);
@@ -396,11 +396,11 @@ namespace Torvolio.CaltaRa
 			{
 				if (ep)
 				{
-					BaseObjectCollList ceilings = gi(environment, ObjectSearchScope.GivenObject, foundation.ParentStory, true);
+					BaseObjectCollList ceilings = PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, foundation.ParentStory, true);
 					BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
 					fl(args, foundations, ceilings, roofs, true);
-					BaseObjectCollList floors = gn(environment, ObjectSearchScope.GivenObject, foundation.ParentStory, ClipObjectType.Wall, foundations);
-					go(args, floors, null, null, null, null, false, true);
+					BaseObjectCollList floors = GetAndUpdateClipFloors(environment, ObjectSearchScope.GivenObject, foundation.ParentStory, ClipObjectType.Wall, foundations);
+					UpdateCeilingIntersection(args, floors, null, null, null, null, false, true);
 				}
 			}
 			else
@@ -492,7 +492,7 @@ namespace Torvolio.CaltaRa
 			if (bearer.Props.WallType == WallType.UpstandBeam)
 			{
 				BaseObjectCollList floors = args.Environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFloor));
-				go(args, floors, bearers, null, null, null, false, true);
+				UpdateCeilingIntersection(args, floors, bearers, null, null, null, false, true);
 			}
 			BaseObjectCollList roofs = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
 			fq(args, bearers, roofs, false);
@@ -524,7 +524,7 @@ namespace Torvolio.CaltaRa
 			BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
 			BaseObjectCollList supports = environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseSupport));
 			BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFloor));
-			go(args, floors, bearers, chimneys, supports, roofs, true, true);
+			UpdateCeilingIntersection(args, floors, bearers, chimneys, supports, roofs, true, true);
 		}
 		private static void ft(UpdateIntersectionArgs args, BaseBearer bearer)
 		{
@@ -591,9 +591,9 @@ namespace Torvolio.CaltaRa
 			foundations.Add(foundation as IBaseObject);
 			BaseObjectCollList otherFoundations = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseFoundation), true);
 			otherFoundations.Remove(foundation);
-			fv(args, foundations, otherFoundations, false);
+			fl(args, foundations, otherFoundations, false);
 			BaseObjectCollList stripFoundations = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseStripFoundation), true);
-			fv(args, foundations, stripFoundations, false);
+			fl(args, foundations, stripFoundations, false);
 			BEnvironment environment = GetEnvironment(foundation.Document);
 			if (environment == null) return;
 			var terrain = environment.Terrain;

@@ -21,9 +21,6 @@ using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyCatalog;
 using Torvolio.CaltaRa.Controls;
-using Torvolio.CaltaRa.Model.Template;
-using Torvolio.CyPlugIn.Common;
-using Torvolio.CyPlugIn.Api;
 using System.Runtime.Remoting.Messaging;
 
 

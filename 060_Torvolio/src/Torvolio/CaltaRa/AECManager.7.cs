@@ -6,9 +6,7 @@ using System.Linq;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Interfaces;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Properties;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
@@ -16,9 +14,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Transform;
-using Torvolio.CyMath.Util;
-using Torvolio.CyMath.Vrml;
+using static Torvolio.CyMath.Util;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
 using Torvolio.PrilaZo;
@@ -59,7 +55,7 @@ public sealed partial class AECManager
         // so the overlap test compares like with like.
         poly2.Transform(((BaseObject) baseChimney).Transformation.Matrix);
         if (baseCeiling.Contour.IsAnyPointInside(poly2))
-          AECManager.AddNew(clippedChimney, baseChimney);
+          AECManager.AddUnique(clippedChimney, baseChimney);
       }
     }
   }
@@ -77,7 +73,7 @@ public sealed partial class AECManager
     BaseObjectCollList parentObject = new BaseObjectCollList();
     parentObject.Add((IBaseObject) chimney);
     BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseRoof), true);
-    BaseObjectCollList ceilings = AECManager.GetCeilings(environment, ObjectSearchScope.Document, null, true);
+    BaseObjectCollList ceilings = AECManager.PrivGetCeilingsCollList(environment, ObjectSearchScope.Document, null, true);
     BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseFloor));
     BaseObjectCollList clippedRooms = new BaseObjectCollList();
     // Affected rooms are chosen from the footprint before any geometry is rebuilt, so the later
@@ -85,8 +81,8 @@ public sealed partial class AECManager
     AECManager.ClipRoom(environment, ObjectSearchScope.Document, null, AECManager.ClipObjectType.Chimney, parentObject, clippedRooms);
     AECManager.InitUpdate(args, roofs, false);
     // The floor step runs before the room step.
-    AECManager.ClipFloor(args, floors, (BaseObjectCollList) null, parentObject, (BaseObjectCollList) null, (BaseObjectCollList) null, false, true);
-    AECManager.ClipCeiling(args, ceilings, (BaseObjectCollList) null, (BaseObjectCollList) null, parentObject, false);
+    AECManager.UpdateCeilingIntersection(args, floors, (BaseObjectCollList) null, parentObject, (BaseObjectCollList) null, (BaseObjectCollList) null, false, true);
+    AECManager.PrivUpdateCeilingIntersections(args, ceilings, (BaseObjectCollList) null, (BaseObjectCollList) null, parentObject, false);
     AECManager.ClipRoom(args, clippedRooms, null, null, null, parentObject, true);
     BaseObjectCollList claddings = AECManager.GetInternalCladdings(environment, clippedRooms);
     AECManager.ClipInternalCladding(args, claddings, (BaseObjectCollList) null, (BaseObjectCollList) null, parentObject, (BaseObjectCollList) null, (BaseObjectCollList) null, false);
@@ -104,8 +100,8 @@ public sealed partial class AECManager
     BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseChimney));
     // Without this removal the chimney would be listed among the chimneys that are subtracted.
     objects.Remove((IBaseObject) chimney);
-    BaseObjectCollList baseObjectCollList1 = AECManager.GetCeilings(environment, ObjectSearchScope.Document, null, true);
-    BaseObjectCollList baseObjectCollList2 = AECManager.GetWalls(environment, ObjectSearchScope.Document, null, WallType.UpstandBeam);
+    BaseObjectCollList baseObjectCollList1 = AECManager.PrivGetCeilingsCollList(environment, ObjectSearchScope.Document, null, true);
+    BaseObjectCollList baseObjectCollList2 = AECManager.fp(environment, ObjectSearchScope.Document, null, WallType.UpstandBeam);
     BaseObjectCollList objects1 = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseSupport));
     BaseObjectCollList baseObjectCollList3 = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseRoof), true);
     BaseObjectCollList objects2 = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseRoofWindow));
@@ -117,8 +113,8 @@ public sealed partial class AECManager
     AECManager.InitUpdate(args, baseObjectCollList3, false);
     // The floor, ceiling, room and cladding steps all get the same cutter lists, so they stay
     // consistent with each other.
-    AECManager.ClipFloor(args, objects3, baseObjectCollList2, objects, objects1, baseObjectCollList3, true, true);
-    AECManager.ClipCeiling(args, baseObjectCollList1, (BaseObjectCollList) null, baseObjectCollList3, objects, true);
+    AECManager.UpdateCeilingIntersection(args, objects3, baseObjectCollList2, objects, objects1, baseObjectCollList3, true, true);
+    AECManager.PrivUpdateCeilingIntersections(args, baseObjectCollList1, (BaseObjectCollList) null, baseObjectCollList3, objects, true);
     AECManager.ClipRoom(args, clippedRooms, baseObjectCollList1, baseObjectCollList3, objects1, objects, true);
     BaseObjectCollList claddings = AECManager.GetInternalCladdings(environment, clippedRooms);
     AECManager.ClipInternalCladding(args, claddings, baseObjectCollList1, objects2, objects, objects1, baseObjectCollList3, true);
@@ -156,7 +152,7 @@ public sealed partial class AECManager
           // A room already marked as clipped by a roof is taken without the bounds test.
           if (baseRoom.IsClippedByRoof())
           {
-            AECManager.AddNew(clippedRooms, baseRoom);
+            AECManager.AddUnique(clippedRooms, baseRoom);
           }
           else
           {
@@ -164,7 +160,7 @@ public sealed partial class AECManager
             {
               // Each roof solid is built only for this test and disposed right after it. That
               // happens once per room and roof pair.
-              Solid roofSolid = AECManager.GetRoofSolid(environment, currObject, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
+              Solid roofSolid = AECManager.PrivGetRoofSolidFromActiveFoil(environment, currObject, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
               if (roofSolid != null)
               {
                 // An empty volume would make the bounds test meaningless, so the geometry is built
@@ -176,7 +172,7 @@ public sealed partial class AECManager
                 // Only a bounding-box overlap is tested here. Rooms that are near a roof but do
                 // not truly intersect it can be included as well.
                 if (bounds1.IntersectsBounds(bounds2))
-                  AECManager.AddNew(clippedRooms, baseRoom);
+                  AECManager.AddUnique(clippedRooms, baseRoom);
                 roofSolid.Dispose();
               }
             }
@@ -190,7 +186,7 @@ public sealed partial class AECManager
           {
             // Ceiling rooms are matched in 2D by contour overlap only. Heights are not compared.
             if (baseCeiling.Contour.IsAnyPointInside(reference1.Contour))
-              AECManager.AddNew(clippedRooms, reference1);
+              AECManager.AddUnique(clippedRooms, reference1);
           }
         }
         break;
@@ -206,7 +202,7 @@ public sealed partial class AECManager
             poly2.Points.Add(new Vector2(-currObject.Width / 2.0, currObject.Depth / 2.0));
             poly2.Transform(((BaseObject) currObject).Transformation.Matrix);
             if (baseRoom.Contour.IsAnyPointInside(poly2))
-              AECManager.AddNew(clippedRooms, baseRoom);
+              AECManager.AddUnique(clippedRooms, baseRoom);
           }
         }
         break;
@@ -224,7 +220,7 @@ public sealed partial class AECManager
             poly2.Points.Add(new Vector2((double) -currObject.SupportProps.Width / 2.0, (double) currObject.SupportProps.Depth / 2.0));
             poly2.Transform(((BaseObject) currObject).Transformation.Matrix);
             if (reference2.Contour.IsAnyPointInside(poly2))
-              AECManager.AddNew(clippedRooms, reference2);
+              AECManager.AddUnique(clippedRooms, reference2);
           }
         }
         break;
@@ -249,7 +245,7 @@ public sealed partial class AECManager
     {
       solidCollList2 = new SolidCollList(roofs.Count);
       foreach (BaseRoof currObject in roofs)
-        solidCollList2.Add(AECManager.GetRoofSolid(args.Environment, currObject, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
+        solidCollList2.Add(AECManager.PrivGetRoofSolidFromActiveFoil(args.Environment, currObject, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
     }
     if (supports != null && supports.Count > 0)
     {
@@ -398,9 +394,9 @@ public sealed partial class AECManager
       foreach (IBaseObject currObject in roofs)
       {
         BaseRoof baseRoof = (BaseRoof) currObject;
-        Torvolio.CySolid.Solid roofSolid1 = AECManager.GetRoofSolid(args.Environment, baseRoof, eRoofSolidTyp.AboveInternalCladding, true, true, true);
+        Torvolio.CySolid.Solid roofSolid1 = AECManager.PrivGetRoofSolidFromActiveFoil(args.Environment, baseRoof, eRoofSolidTyp.AboveInternalCladding, true, true, true);
         solidCollList2.Add(roofSolid1);
-        Torvolio.CySolid.Solid roofSolid2 = AECManager.GetRoofSolid(args.Environment, baseRoof, eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, true, true, true);
+        Torvolio.CySolid.Solid roofSolid2 = AECManager.PrivGetRoofSolidFromActiveFoil(args.Environment, baseRoof, eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, true, true, true);
         solidCollList2.Add(roofSolid2);
         Poly3List surfaces = baseRoof.GetSurfaces(RoofStyleBaseProperties.RoofSurfaceFlags.All);
         if (surfaces != null)
@@ -570,8 +566,8 @@ public sealed partial class AECManager
     BaseObjectCollList objects6 = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BRoom));
     if (objects1.Count > 0)
     {
-      solidCollList1 = AECManager.GetTopSolids(environment, ObjectSearchScope.Document, eRoofSolidTyp.AboveInternalCladding, true, true, true);
-      solidCollList2 = AECManager.GetTopSolids(environment, ObjectSearchScope.Document, eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, true, true, true);
+      solidCollList1 = AECManager.PrivGetRoofSolidCollListFromActiveFoil(environment, ObjectSearchScope.Document, eRoofSolidTyp.AboveInternalCladding, true, true, true);
+      solidCollList2 = AECManager.PrivGetRoofSolidCollListFromActiveFoil(environment, ObjectSearchScope.Document, eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, true, true, true);
     }
     AECManager.ClipInternalCladding(args, objects2, objects3, objects5, objects6, objects4, solidCollList1, solidCollList2);
   }
@@ -590,7 +586,7 @@ public sealed partial class AECManager
     parentObject1.Add((IBaseObject) cladding.Room);
     BaseObjectCollList parentObject2 = new BaseObjectCollList();
     parentObject2.Add((IBaseObject) cladding);
-    BaseObjectCollList ceilings = AECManager.GetCeilings(environment, ObjectSearchScope.GivenObject, storyFromFoil, true);
+    BaseObjectCollList ceilings = AECManager.PrivGetCeilingsCollList(environment, ObjectSearchScope.GivenObject, storyFromFoil, true);
     BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseRoof), true);
     BaseObjectCollList supports = environment.GetObjects(ObjectSearchScope.GivenObject, (BaseObject) storyFromFoil, typeof (BaseSupport));
     BaseObjectCollList chimneys = environment.GetObjects(ObjectSearchScope.Document, (BaseObject) null, typeof (BaseChimney));

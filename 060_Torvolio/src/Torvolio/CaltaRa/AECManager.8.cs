@@ -116,10 +116,10 @@ namespace Torvolio.CaltaRa
             System.Type type = elem.GetType();
 
             // The second lookup is tried only when the first finds no category.
-            global::Torvolio.CyCore.BaseObjectCategory category = en.FindCategoryByType(type);
+            global::Torvolio.CyCore.BaseObjectCategory category = categories.FindCategoryByType(type);
             if (category == null)
             {
-                category = eo.FindCategoryByType(type);
+                category = privateCategories.FindCategoryByType(type);
             }
 
             return category != null;
@@ -837,19 +837,19 @@ namespace Torvolio.CaltaRa
             global::Torvolio.CyCore.Collections.BaseObjectCollList roofsInDoc = env.GetObjects(scope, null, typeof(global::Torvolio.CaltaRa.Elements.BaseRoof), true);
             if ((roofsInDoc != null) && (roofsInDoc.Count > 0))
             {
-                wallRoofSolids = GetRoofSolids(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveConstructionLayer, true, false, false);
+                wallRoofSolids = PrivGetRoofSolidCollListFromActiveFoil(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveConstructionLayer, true, false, false);
 
-                ceilingRoofSolids = GetRoofSolids(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveConstructionLayer, false, false, false);
+                ceilingRoofSolids = PrivGetRoofSolidCollListFromActiveFoil(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveConstructionLayer, false, false, false);
 
-                claddingRoofSolids = GetRoofSolids(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveRaftersCladding, true, false, false);
+                claddingRoofSolids = PrivGetRoofSolidCollListFromActiveFoil(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveRaftersCladding, true, false, false);
 
-                wallInnerRoofSolids = GetRoofSolids(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, CyAEC.Elements.Roof.eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, false, true, false);
+                wallInnerRoofSolids = PrivGetRoofSolidCollListFromActiveFoil(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, CaltaRa.Elements.Roof.eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, false, true, false);
 
-                roomRoofSolids = GetRoofSolids(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveInternalCladding, true, true, false);
+                roomRoofSolids = PrivGetRoofSolidCollListFromActiveFoil(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, global::Torvolio.CaltaRa.Elements.Roof.eRoofSolidTyp.AboveInternalCladding, true, true, false);
 
-                claddingSolids = GetRoofSolids(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, CyAEC.Elements.Roof.eRoofSolidTyp.AboveInternalCladding, true, true, true);
+                claddingSolids = PrivGetRoofSolidCollListFromActiveFoil(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, CaltaRa.Elements.Roof.eRoofSolidTyp.AboveInternalCladding, true, true, true);
 
-                bearerRoofSolids = GetRoofSolids(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, CyAEC.Elements.Roof.eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, true, true, true);
+                bearerRoofSolids = PrivGetRoofSolidCollListFromActiveFoil(env, global::Torvolio.CaltaRa.Model.ObjectSearchScope.Document, CaltaRa.Elements.Roof.eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, true, true, true);
             }
 
             global::Torvolio.CyCore.Collections.BaseObjectCollList chimneyInDoc = env.GetObjects(scope, null, typeof(global::Torvolio.CaltaRa.Elements.BaseChimney));

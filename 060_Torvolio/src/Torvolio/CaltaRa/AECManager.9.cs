@@ -5,33 +5,22 @@ using System.IO;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyGUI.Ribbon;
-using Torvolio.CyGUI.Ribbon.Gallery;
-using Torvolio.CyGUI.Menues;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyRoof.Elements;
-using Torvolio.CyRoof.Elements.Bars;
-using Torvolio.CyRoof.Elements.Plate;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Elements.Balcony;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Model.Coordination;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Base;
-using Torvolio.PrilaZo.Base;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Elements.New;
-using Torvolio.CaltaRa.Elements.New.Roof;
 using Torvolio.CaltaRa.Printing;
 using Torvolio.CyCatalog;
-using Torvolio.CaltaRa.NcStruct;
 using Torvolio.CaltaRa.Resources;
 
 
@@ -348,7 +337,7 @@ namespace Torvolio.CaltaRa
 
                 Torvolio.CaltaRa.Elements.Wall.WallIntersector.ValidateFixedIntersections(args.Document);
 
-                bool redrawn = AECManager.StopRedraw(args);
+                bool redrawn = AECManager.BeginIntersectionUpdate(args);
                 try
                 {
                     BaseObjectCollList allWalls = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseWall), true);
@@ -633,7 +622,7 @@ namespace Torvolio.CaltaRa
                     // Redraw is restored and the selection and print-sequence handlers are
                     // attached even when the repair fails, matching what OnDocumentCreated
                     // attaches for new documents.
-                    AECManager.RestoreRedraw(args, redrawn);
+                    AECManager.EndIntersectionUpdate(args, redrawn);
                     // add handlers for observing container changes
                     e.Document.SelectingBaseObject += new SelectObjectEventHandler(SelectingBaseObject);
                     e.Document.DeselectingBaseObject += new SelectObjectEventHandler(DeselectingBaseObject);
@@ -842,14 +831,14 @@ namespace Torvolio.CaltaRa
 
 			private static void SelectingBaseObject(object sender, Torvolio.CyCore.SelectObjectEventArgs e)
 			{
-				CyAEC.Elements.BaseWall wall = e.BaseObject as CyAEC.Elements.BaseWall;
+				CaltaRa.Elements.BaseWall wall = e.BaseObject as CaltaRa.Elements.BaseWall;
 				if (wall != null)
 					wall.AddOrRemoveGrips2D(e, false);
 			}
 
 			private static void DeselectingBaseObject(object sender, Torvolio.CyCore.SelectObjectEventArgs e)
 			{
-				CyAEC.Elements.BaseWall wall = e.BaseObject as CyAEC.Elements.BaseWall;
+				CaltaRa.Elements.BaseWall wall = e.BaseObject as CaltaRa.Elements.BaseWall;
 				if (wall != null)
 					wall.AddOrRemoveGrips2D(e, true);
 			}
@@ -882,7 +871,7 @@ namespace Torvolio.CaltaRa
             }
         }
 
-        private static void RegisterGlobalCategory(bool inPublicList, string type, Type baseObjectType, string baseObjectName)
+        private static void RegisterStaticType(bool inPublicList, string type, Type baseObjectType, string baseObjectName)
         {
             if (type == null)
             {

@@ -137,7 +137,7 @@ namespace Torvolio.CaltaRa
                         {
                             BaseRoof roof = (BaseRoof)o2;
                             if (roof.RoofCladdingBottom != null && d_floorTop >= roof.GetLevelZ() + roof.RoofCladdingBottom.Min.z)
-                                AECManager.AddIfMissing(result, floor);
+                                AECManager.AddUnique(result, floor);
                         }
                     }
                     break;
@@ -153,7 +153,7 @@ namespace Torvolio.CaltaRa
                             // when the floor contour contains a point of the wall's intersected
                             // top-view edges.
                             if (floor.Room.Parent as BStory == wall.ParentStory && floor.Contour.IsAnyPointInside(wall.TopViewEdgesIntersected))
-                                AECManager.AddIfMissing(result, floor);
+                                AECManager.AddUnique(result, floor);
                         }
                     }
                     break;
@@ -168,7 +168,7 @@ namespace Torvolio.CaltaRa
                             // Under beams never clip floors in this test.
                             if (bearer.Props.WallType != WallType.UnderBeam)
                                 if (floor.Room.Parent as BStory == bearer.ParentStory && floor.Contour.IsAnyPointInside(bearer.TopViewEdgesIntersected))
-                                    AECManager.AddIfMissing(result, floor);
+                                    AECManager.AddUnique(result, floor);
                         }
                     }
                     break;
@@ -190,7 +190,7 @@ namespace Torvolio.CaltaRa
                             chmBox.Transform(b_chimney.Transformation.Matrix);
 
                             if (fBBox.Intersect(chmBox))
-                                AECManager.AddIfMissing(result, floor);
+                                AECManager.AddUnique(result, floor);
                         }
                     }
                     break;
@@ -211,7 +211,7 @@ namespace Torvolio.CaltaRa
                             supBox.Transform(support.Transformation.Matrix);
 
                             if (fBBox.Intersect(supBox))
-                                AECManager.AddIfMissing(result, floor);
+                                AECManager.AddUnique(result, floor);
                         }
                     }
                     break;
@@ -292,7 +292,7 @@ namespace Torvolio.CaltaRa
                     BaseRoof r = (BaseRoof)o;
                     // A fresh roof solid is computed for each roof. It is owned by
                     // computedClippingSolids and is freed with it at the end.
-                    computedClippingSolids.Add(AECManager.ComputeRoofClippingSolid(args.Environment, r, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
+                    computedClippingSolids.Add(AECManager.PrivGetRoofSolidFromActiveFoil(args.Environment, r, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
                 }
             }
 
@@ -502,13 +502,13 @@ namespace Torvolio.CaltaRa
                                 // computing it is costly.
                                 if (roof.RoofCladdingBottom != null && supStory.Level + support.Height >= roof.GetLevelZ() + roof.RoofCladdingBottom.Min.z)
                                 {
-                                    Solid roofSolid = AECManager.ComputeRoofClippingSolid(env, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
+                                    Solid roofSolid = AECManager.PrivGetRoofSolidFromActiveFoil(env, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
                                     if (roofSolid != null)
                                     {
                                         IBounds supportBounds = support.HullSolid.GetBounds();
                                         IBounds roofBounds = roofSolid.GetBounds();
                                         if (supportBounds.IntersectsBounds(roofBounds))
-                                            AECManager.AddIfMissing(content, support);
+                                            AECManager.AddUnique(content, support);
                                         // The roof solid serves only the bounds test and is
                                         // disposed straight after.
                                         roofSolid.Dispose();
@@ -543,7 +543,7 @@ namespace Torvolio.CaltaRa
                                     bc.Points.Add(new Vector2(-support.SupportProps.Width / 2, support.SupportProps.Depth / 2));
                                     bc.Transform(support.Transformation.Matrix);
                                     if (ceiling.Contour.IsAnyPointInside(bc))
-                                        AECManager.AddIfMissing(content, support);
+                                        AECManager.AddUnique(content, support);
                                 }
                             }
                         }
@@ -578,7 +578,7 @@ namespace Torvolio.CaltaRa
                 foreach (IBaseObject o in roofs)
                 {
                     BaseRoof roof = (BaseRoof)o;
-                    roofClippingSolids.Add(AECManager.ComputeRoofClippingSolid(args.Environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
+                    roofClippingSolids.Add(AECManager.PrivGetRoofSolidFromActiveFoil(args.Environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
                 }
             }
             if (ceilings != null && ceilings.Count > 0)
@@ -757,7 +757,7 @@ namespace Torvolio.CaltaRa
                             IBounds wallBounds = bOpening.OpeningSolid.GetBounds();
                             IBounds ceilingBounds = cmpSolid.GetBounds();
                             if (wallBounds.IntersectsBounds(ceilingBounds))
-                                AECManager.AddIfMissing(content, bOpening);
+                                AECManager.AddUnique(content, bOpening);
                         }
                 }
             }

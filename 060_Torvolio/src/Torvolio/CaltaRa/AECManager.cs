@@ -29,33 +29,38 @@ public sealed partial class AECManager
 {
 	private static CyConfig aecTables;
 
+	/// <summary>
+	/// Whether the elements are clipped against each other; on until DisableClipping turns it off.
+	/// </summary>
+	private static bool ep = true;
+
 	public static AECMaterial RowMarkerMaterial;
 
 	public static AECMaterial ColumnMarkerMaterial;
 
-	public static AECMaterialDatabase MaterialDatabase => AECManager.ek;
+	public static AECMaterialDatabase MaterialDatabase => AECManager.materialDatabase;
 
-	public static AECMaterialContainer UserMaterials => AECManager.el;
+	public static AECMaterialContainer UserMaterials => AECManager.materialContainer;
 
 	public static CyConfig AecTables => AECManager.aecTables;
 
-	public static int CustomLayoutFileTypeID => AECManager.ej.CustomLayoutFileTypeID;
+	public static int CustomLayoutFileTypeID => AECManager.DocumentHandling.CustomLayoutFileTypeID;
 
-	public static int CustomProfileFileTypeID => AECManager.ej.CustomProfileFileTypeID;
+	public static int CustomProfileFileTypeID => AECManager.DocumentHandling.CustomProfileFileTypeID;
 
-	public static int CustomOpeningConstructionFileTypeID => AECManager.ej.CustomOpeningConstructionFileTypeID;
+	public static int CustomOpeningConstructionFileTypeID => AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID;
 
-	public static int CustomRailingFileTypeID => AECManager.ej.CustomRailingFileTypeID;
+	public static int CustomRailingFileTypeID => AECManager.DocumentHandling.CustomRailingFileTypeID;
 
-	public static int CustomFenceFileTypeID => AECManager.ej.CustomFenceFileTypeID;
+	public static int CustomFenceFileTypeID => AECManager.DocumentHandling.CustomFenceFileTypeID;
 
-	public static int CustomBarArrangementFileTypeID => AECManager.ej.CustomBarArrangementFileTypeID;
+	public static int CustomBarArrangementFileTypeID => AECManager.DocumentHandling.CustomBarArrangementFileTypeID;
 
-	public static int CustomSolidConstructionFileTypeID => AECManager.ej.CustomSolidConstructionFileTypeID;
+	public static int CustomSolidConstructionFileTypeID => AECManager.DocumentHandling.CustomSolidConstructionFileTypeID;
 
-	public static Categories SubtractionElements => AECManager.en;
+	public static Categories SubtractionElements => AECManager.categories;
 
-	public static Categories SubtractionObjects => AECManager.eo;
+	public static Categories SubtractionObjects => AECManager.privateCategories;
 
 	private AECManager()
 	{
@@ -96,8 +101,8 @@ public sealed partial class AECManager
 	/// </summary>
 	public static void Initialize()
 	{
-		AECManager.ek.ReadDatabase();
-		AECManager.ek.ReadDefaults();
+		AECManager.materialDatabase.ReadDatabase();
+		AECManager.materialDatabase.ReadDefaults();
 		AECManager.RowMarkerMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatWindowConstructionGlass"), false, true);
 		AECManager.RowMarkerMaterial.LoadVisuMaterial();
 		AECManager.RowMarkerMaterial.VisuMaterial.BaseColor = new Color4(Color.Green);
@@ -121,98 +126,98 @@ public sealed partial class AECManager
 		{
 			AECManager.aecTables = new CyConfig(Torvolio.CaltaRa.Resources.Strings.filAecTables, false, CyConfigStorageType.Resource);
 		}
-		AECManager.el.Read();
+		AECManager.materialContainer.Read();
 		AECManager.RegisterBaseProperties();
-		AECManager.es();
-		AECManager.ht();
+		AECManager.RegisterBaseObjectTypes();
+		AECManager.CyAECLocalize();
 		IORegister iORegister = new IORegister(Torvolio.CaltaRa.Resources.Strings.strLayoutFileDescription);
 		iORegister.Loaders.Add(new LayoutLoader());
 		iORegister.Writers.Add(new LayoutWriter());
-		iORegister.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.Folder);
+		iORegister.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.None);
 		iORegister.UpdateSupportedFileTypes();
 		iORegister.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strLayoutDetailsFormat;
 		iORegister.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strLayoutUnknown;
-		// The ID returned by the registry is kept in ej. The CustomXxxFileTypeID properties read
+		// The ID returned by the registry is kept in DocumentHandling. The CustomXxxFileTypeID properties read
 		// it from there, and the categories created further down are built from it.
-		AECManager.ej.CustomLayoutFileTypeID = IOManager.IORegistry.Add(iORegister);
+		AECManager.DocumentHandling.CustomLayoutFileTypeID = IOManager.IORegistry.Add(iORegister);
 		IORegister iORegister2 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strProfileFileDescription);
 		iORegister2.Loaders.Add(new ProfileLoader());
 		iORegister2.Writers.Add(new ProfileWriter());
-		iORegister2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.Folder);
+		iORegister2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.None);
 		iORegister2.UpdateSupportedFileTypes();
 		iORegister2.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strProfileDetailsFormat;
 		iORegister2.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strProfileUnknown;
-		AECManager.ej.CustomProfileFileTypeID = IOManager.IORegistry.Add(iORegister2);
+		AECManager.DocumentHandling.CustomProfileFileTypeID = IOManager.IORegistry.Add(iORegister2);
 		IORegister iORegister3 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strSolidFileDescription);
 		iORegister3.Loaders.Add(new SolidConstructionLoader());
 		iORegister3.Writers.Add(new SolidConstructionWriter());
-		iORegister3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathSolidConstructions", "Solids"), PathFlags.Folder);
+		iORegister3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathSolidConstructions", "Solids"), PathFlags.None);
 		iORegister3.UpdateSupportedFileTypes();
 		iORegister3.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strSolidDetailsFormat;
 		iORegister3.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strSolidUnknown;
-		AECManager.ej.CustomSolidConstructionFileTypeID = IOManager.IORegistry.Add(iORegister3);
+		AECManager.DocumentHandling.CustomSolidConstructionFileTypeID = IOManager.IORegistry.Add(iORegister3);
 		IORegister iORegister4 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strOpeningConstructionFileDescription);
 		iORegister4.Loaders.Add(new ConstructionLoader());
 		iORegister4.Writers.Add(new ConstructionWriter());
-		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.Folder);
-		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.Folder);
+		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.None);
+		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.None);
 		iORegister4.UpdateSupportedFileTypes();
 		iORegister4.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strOpeningConstructionDetailsFormat;
 		iORegister4.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strOpeningConstructionUnknown;
-		AECManager.ej.CustomOpeningConstructionFileTypeID = IOManager.IORegistry.Add(iORegister4);
+		AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID = IOManager.IORegistry.Add(iORegister4);
 		IORegister iORegister5 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strBarArrangementFileDescription);
 		iORegister5.Loaders.Add(new BarArrangementLoader());
 		iORegister5.Writers.Add(new BarArrangementWriter());
-		iORegister5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.Folder);
+		iORegister5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.None);
 		iORegister5.UpdateSupportedFileTypes();
 		iORegister5.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strBarArrangementDetailsFormat;
 		iORegister5.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarArrangementUnknown;
-		AECManager.ej.CustomBarArrangementFileTypeID = IOManager.IORegistry.Add(iORegister5);
+		AECManager.DocumentHandling.CustomBarArrangementFileTypeID = IOManager.IORegistry.Add(iORegister5);
 		// Railings, fences and symbols already have registry entries. Their loaders and writers
 		// are added to those existing entries, and their IDs are looked up with IndexOf rather
 		// than created with Add.
 		IORegister iORegister6 = IOManager.IORegistry[CyFileType.BarRailing];
 		iORegister6.Loaders.Add(new RailingLoader());
 		iORegister6.Writers.Add(new RailingWriter());
-		iORegister6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.Folder);
+		iORegister6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.None);
 		iORegister6.UpdateSupportedFileTypes();
 		iORegister6.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strRailingDetailsFormat;
 		iORegister6.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarRailingUnknown;
-		AECManager.ej.CustomRailingFileTypeID = IOManager.IORegistry.IndexOf(iORegister6);
+		AECManager.DocumentHandling.CustomRailingFileTypeID = IOManager.IORegistry.IndexOf(iORegister6);
 		IORegister iORegister7 = IOManager.IORegistry[CyFileType.BarFence];
 		iORegister7.Loaders.Add(new FenceLoader());
 		iORegister7.Writers.Add(new FenceWriter());
-		iORegister7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.Folder);
+		iORegister7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.None);
 		iORegister7.UpdateSupportedFileTypes();
 		iORegister7.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strFenceDetailsFormat;
 		// Fences use the same unknown-format text as railings.
 		iORegister7.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarRailingUnknown;
-		AECManager.ej.CustomFenceFileTypeID = IOManager.IORegistry.IndexOf(iORegister7);
+		AECManager.DocumentHandling.CustomFenceFileTypeID = IOManager.IORegistry.IndexOf(iORegister7);
 		IORegister iORegister8 = IOManager.IORegistry[CyFileType.Symbol];
 		iORegister8.Loaders.Add(new PowerSymbolLoader());
 		iORegister8.Writers.Add(new SymbolWriter());
 		// Power symbols are looked up under the catalog path rather than the AEC path, in a folder
 		// named after the current UI culture.
-		iORegister8.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.Folder);
+		iORegister8.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.None);
 		iORegister8.UpdateSupportedFileTypes();
 		iORegister8.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strPowerSymbolDetailsFormat;
 		iORegister8.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strPowerSymbolUnknown;
-		AECManager.ej.CustomPowerSymbolfileTypeID = IOManager.IORegistry.IndexOf(iORegister8);
+		AECManager.DocumentHandling.CustomPowerSymbolfileTypeID = IOManager.IORegistry.IndexOf(iORegister8);
 		// The catalog categories are only added when IOManager has already been initialized. When
 		// it has not, the file types above are still registered, but no categories are added and
 		// no object-group tool is mapped.
 		if (IOManager.IsInitialized)
 		{
-			AECCategory aECCategory = new AECCategory(AECCategoryType.DoorConstructions, CyFileType.CustomData, AECManager.ej.CustomOpeningConstructionFileTypeID);
-			aECCategory.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.Folder);
+			AECCategory aECCategory = new AECCategory(AECCategoryType.DoorConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
+			aECCategory.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.None);
 			aECCategory.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory);
 			AECCategory aECCategory2 = new AECCategory(AECCategoryType.Doors, CyFileType.DrawIdent);
-			aECCategory2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoors", "Doors"), PathFlags.Folder);
+			aECCategory2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoors", "Doors"), PathFlags.None);
 			aECCategory2.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory2);
-			AECCategory aECCategory3 = new AECCategory(AECCategoryType.WindowConstructions, CyFileType.CustomData, AECManager.ej.CustomOpeningConstructionFileTypeID);
-			aECCategory3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.Folder);
+			AECCategory aECCategory3 = new AECCategory(AECCategoryType.WindowConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
+			aECCategory3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.None);
 			aECCategory3.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory3);
 			// Only some categories are also registered as catalog folders. The key is each
@@ -220,71 +225,71 @@ public sealed partial class AECManager
 			// on that key.
 			Catalog.FileTypeCategoryFolders.Add(aECCategory3.DefaultPaths.GetDefaultPath(), aECCategory3);
 			AECCategory aECCategory4 = new AECCategory(AECCategoryType.Windows, CyFileType.DrawIdent);
-			aECCategory4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindows", "Windows"), PathFlags.Folder);
+			aECCategory4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindows", "Windows"), PathFlags.None);
 			aECCategory4.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory4);
 			AECCategory aECCategory5 = new AECCategory(AECCategoryType.RoofWindows, CyFileType.DrawIdent);
-			aECCategory5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRoofWindows", "RoofWindows"), PathFlags.Folder);
+			aECCategory5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRoofWindows", "RoofWindows"), PathFlags.None);
 			aECCategory5.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory5);
-			AECCategory aECCategory6 = new AECCategory(AECCategoryType.Layouts, CyFileType.CustomData, AECManager.ej.CustomLayoutFileTypeID);
-			aECCategory6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.Folder);
+			AECCategory aECCategory6 = new AECCategory(AECCategoryType.Layouts, CyFileType.Custom, AECManager.DocumentHandling.CustomLayoutFileTypeID);
+			aECCategory6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory6);
-			AECCategory aECCategory7 = new AECCategory(AECCategoryType.Profiles, CyFileType.CustomData, AECManager.ej.CustomProfileFileTypeID);
-			aECCategory7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.Folder);
+			AECCategory aECCategory7 = new AECCategory(AECCategoryType.Profiles, CyFileType.Custom, AECManager.DocumentHandling.CustomProfileFileTypeID);
+			aECCategory7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory7);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory7.DefaultPaths.GetDefaultPath(), aECCategory7);
-			AECCategory aECCategory8 = new AECCategory(AECCategoryType.SolidConstructions, CyFileType.CustomData, AECManager.ej.CustomSolidConstructionFileTypeID);
+			AECCategory aECCategory8 = new AECCategory(AECCategoryType.SolidConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomSolidConstructionFileTypeID);
 			// This uses a different config key than the one used for the solid registration above.
 			// The two share the same fallback value, "Solids", so they only point to different
 			// folders when the config overrides one of the keys.
-			aECCategory8.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolids", "Solids"), PathFlags.Folder);
+			aECCategory8.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolids", "Solids"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory8);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory8.DefaultPaths.GetDefaultPath(), aECCategory8);
-			AECCategory aECCategory9 = new AECCategory(AECCategoryType.BarArrangement, CyFileType.CustomData, AECManager.ej.CustomBarArrangementFileTypeID);
-			aECCategory9.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.Folder);
+			AECCategory aECCategory9 = new AECCategory(AECCategoryType.BarArrangement, CyFileType.Custom, AECManager.DocumentHandling.CustomBarArrangementFileTypeID);
+			aECCategory9.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory9);
-			AECCategory aECCategory10 = new AECCategory(AECCategoryType.Railings, CyFileType.CustomData, AECManager.ej.CustomRailingFileTypeID);
-			aECCategory10.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.Folder);
+			AECCategory aECCategory10 = new AECCategory(AECCategoryType.Railings, CyFileType.Custom, AECManager.DocumentHandling.CustomRailingFileTypeID);
+			aECCategory10.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.None);
 			aECCategory10.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory10);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory10.DefaultPaths.GetDefaultPath(), aECCategory10);
-			AECCategory aECCategory11 = new AECCategory(AECCategoryType.Fences, CyFileType.CustomData, AECManager.ej.CustomFenceFileTypeID);
-			aECCategory11.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.Folder);
+			AECCategory aECCategory11 = new AECCategory(AECCategoryType.Fences, CyFileType.Custom, AECManager.DocumentHandling.CustomFenceFileTypeID);
+			aECCategory11.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.None);
 			aECCategory11.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory11);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory11.DefaultPaths.GetDefaultPath(), aECCategory11);
-			AECCategory aECCategory12 = new AECCategory(AECCategoryType.PowerSymbols, CyFileType.CustomData, AECManager.ej.CustomPowerSymbolfileTypeID);
+			AECCategory aECCategory12 = new AECCategory(AECCategoryType.PowerSymbols, CyFileType.Custom, AECManager.DocumentHandling.CustomPowerSymbolfileTypeID);
 			// The value read for "Catalog-SubPathGraphics2D" is used here as the name of another
 			// config key, and "Elektro" is the fallback. This is not the same path that was built
 			// for the symbol registration above.
-			aECCategory12.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), "Elektro"), PathFlags.Folder);
+			aECCategory12.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), "Elektro"), PathFlags.None);
 			aECCategory12.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory12);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory12.DefaultPaths.GetDefaultPath(), aECCategory12);
 			AECCategory aECCategory13 = new AECCategory(AECCategoryType.SolarPanels, CyFileType.DrawIdent);
-			aECCategory13.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.Folder);
+			aECCategory13.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.None);
 			aECCategory13.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory13);
 			// The object-group registry entry is refreshed before its category is created, and its
 			// details text is set right after the category is added.
-			IOManager.IORegistry[CyFileType.ObjectGroup].UpdateSupportedFileTypes();
-			AECCategory aECCategory14 = new AECCategory(AECCategoryType.ObjectGroups, CyFileType.ObjectGroup, 11);
-			aECCategory14.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.Folder);
+			IOManager.IORegistry[CyFileType.ObjectGroups].UpdateSupportedFileTypes();
+			AECCategory aECCategory14 = new AECCategory(AECCategoryType.ObjectGroups, CyFileType.ObjectGroups, 11);
+			aECCategory14.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory14);
-			IOManager.IORegistry[CyFileType.ObjectGroup].FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strObjectGroupsPlural;
+			IOManager.IORegistry[CyFileType.ObjectGroups].FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strObjectGroupsPlural;
 			AECCategory aECCategory15 = new AECCategory(AECCategoryType.Blinds, CyFileType.DrawIdent);
 			// Blinds reuse the solar panel key and folder, so both categories share one default
 			// path.
-			aECCategory15.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.Folder);
+			aECCategory15.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.None);
 			aECCategory15.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory15);
 			AECCategory aECCategory16 = new AECCategory(AECCategoryType.Fittings, CyFileType.DrawIdent);
-			aECCategory16.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathFittings", "Bauteile\\Fenster_Tueren\\Beschlaege"), PathFlags.Folder);
+			aECCategory16.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathFittings", "Bauteile\\Fenster_Tueren\\Beschlaege"), PathFlags.None);
 			aECCategory16.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory16);
 			AECCategory aECCategory17 = new AECCategory(AECCategoryType.Shutters, CyFileType.DrawIdent);
-			aECCategory17.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathShutters", "Bauteile\\Fenster_Tueren\\Jalousien"), PathFlags.Folder);
+			aECCategory17.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathShutters", "Bauteile\\Fenster_Tueren\\Jalousien"), PathFlags.None);
 			aECCategory17.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory17);
 			// Placing from the object-group category uses the specialized group tool. The lookup

@@ -107,7 +107,7 @@ namespace Torvolio.CaltaRa
 		        this.northGermanPlain = info.GetBoolean("NorthGermanPlain");
 		        // SnowLoadUser is only read when the class version reported for this type is above
 		        // 1; version 1 data has no such entry.
-		        if (CyUtil.Serialization.Util.GetCurrentClassVersion(GetType().FullName) > 1)
+		        if (PrilaZo.Serialization.Util.GetCurrentClassVersion(GetType().FullName) > 1)
 		        {
                     this._snowLoadUser = info.GetDouble("SnowLoadUser");
 		        }

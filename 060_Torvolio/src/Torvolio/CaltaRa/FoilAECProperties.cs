@@ -6,9 +6,7 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Globalization;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.CyDialogPages;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Document;
 using Torvolio.CyCore.Attributes;
 
 namespace Torvolio.CaltaRa

@@ -11,7 +11,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Helpers;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Document;
 
 namespace Torvolio.CaltaRa
 {

@@ -4,12 +4,8 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyMath;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Document;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Primitives;
-using Torvolio.CyVisu.Rendering;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Matrix;
 using Torvolio.CyVisu.Geometry;
 
 namespace Torvolio.CaltaRa

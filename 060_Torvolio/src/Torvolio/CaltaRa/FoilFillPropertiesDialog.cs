@@ -45,7 +45,7 @@ namespace Torvolio.CaltaRa
     private Panel pnlFilling;
     private System.Windows.Forms.CheckBox chkWithFilling;
 
-    private readonly List<h.ai> customItems = new List<h.ai>();
+    private readonly List<ObjectRenderStyle> customItems = new List<ObjectRenderStyle>();
     private List<BaseObject> checkedObjects = new List<BaseObject>();
     private BaseObject currentObject;
     private BaseObject highlightedObject;
@@ -59,7 +59,7 @@ namespace Torvolio.CaltaRa
     private IBaseObject previousHighlightedObject;
     private bool applyControlValues;
     private bool isBulkChecking;
-    private static h.ai lastSettings;
+    private static ObjectRenderStyle lastSettings;
 
     public FoilFillPropertiesDialog()
     {
@@ -97,7 +97,7 @@ namespace Torvolio.CaltaRa
           ICustom2DRepProvider e = baseObject as ICustom2DRepProvider;
           if (e != null)
           {
-            if (e.AllowDrawCustom && e.DrawCustom) this.customItems.Add(new h.ai(e));
+            if (e.AllowDrawCustom && e.DrawCustom) this.customItems.Add(new ObjectRenderStyle(e));
 
             if (walO is BaseWall)
             {
@@ -151,7 +151,7 @@ namespace Torvolio.CaltaRa
       this.clrPreview.Color = Color.Green;
 
       if (FoilFillPropertiesDialog.lastSettings == null)
-        FoilFillPropertiesDialog.lastSettings = new h.ai();
+        FoilFillPropertiesDialog.lastSettings = new ObjectRenderStyle();
 
       this.clrNew.Color = FoilFillPropertiesDialog.lastSettings.DrawColor;
       this.cbFillStyle.SelectedHatchStyle = FoilFillPropertiesDialog.lastSettings.HatchStyle;
@@ -324,7 +324,7 @@ namespace Torvolio.CaltaRa
       if (bIsPreview)
         foreach (V2DObject v2DObject in this.displayObjects)
         {
-          h.ai equalItem = this.customItems.Find(item => item.Bo.ObjectGuid == v2DObject.Owner.ObjectGuid);
+          ObjectRenderStyle equalItem = this.customItems.Find(item => item.Bo.ObjectGuid == v2DObject.Owner.ObjectGuid);
 
           if (equalItem != null)
           {
@@ -392,7 +392,7 @@ namespace Torvolio.CaltaRa
           Guid? ignoreGuid = this.previousHighlightedObject?.ObjectGuid;
           if (ownerGuid == ignoreGuid)
           {
-            h.ai item = this.customItems.Find(entry => entry.Bo == this.displayObjects[i].Owner);
+            ObjectRenderStyle item = this.customItems.Find(entry => entry.Bo == this.displayObjects[i].Owner);
             if (item != null)
             {
               this.displayObjects[i].LineProps = this.displayObjects[i].LineProps != null ? new LineProperties(this.displayObjects[i].LineProps) : null;
@@ -445,7 +445,7 @@ namespace Torvolio.CaltaRa
         else if (curV2DObj.Owner != this.currentObject && !genForAll) continue;
 
         bool chngRes = false;
-        h.ai item = this.customItems.Find(entry => entry.Bo == curV2DObj.Owner);
+        ObjectRenderStyle item = this.customItems.Find(entry => entry.Bo == curV2DObj.Owner);
         if (item == null && curV2DObj.Owner is BSymbol && (this.originalObjects[i].Tag is Guid))
           item = this.customItems.Find(entry => entry.Bo.ObjectGuid == (Guid)this.originalObjects[i].Tag);
 
@@ -555,7 +555,7 @@ namespace Torvolio.CaltaRa
     /// The meaning of setFromSelector is reversed against the BaseObject overload: true loads the
     /// controls from the item, false writes the control values into the item.
     /// </summary>
-    private void SyncSettings(h.ai hatchObj, bool setFromSelector)
+    private void SyncSettings(ObjectRenderStyle hatchObj, bool setFromSelector)
     {
       this.isUpdatingControls = true;
 
@@ -686,14 +686,14 @@ namespace Torvolio.CaltaRa
       // click toggles the element's custom state.
       if (this.currentObject != bo && Control.ModifierKeys == Keys.Control)
       {
-        h.ai equalItem = this.customItems.Find(item => item.Bo == this.currentObject);
+        ObjectRenderStyle equalItem = this.customItems.Find(item => item.Bo == this.currentObject);
         if (equalItem != null)
         {
           this.SyncSettings(equalItem, Control.ModifierKeys == Keys.Control);
           return;
         }
 
-        this.customItems.Add(new h.ai(this.currentObject));
+        this.customItems.Add(new ObjectRenderStyle(this.currentObject));
         equalItem = this.customItems[this.customItems.Count - 1];
         if (equalItem != null)
         {
@@ -703,17 +703,17 @@ namespace Torvolio.CaltaRa
           equalItem.HatchStyle = this.cbFillStyle.SelectedHatchStyle;
         }
         else
-          this.customItems.Add(new h.ai(this.currentObject, this.clrNew.Color, this.cbFillStyle.SelectedHatchStyle, SelectedFillStyle, this.clrFilling.Color));
+          this.customItems.Add(new ObjectRenderStyle(this.currentObject, this.clrNew.Color, this.cbFillStyle.SelectedHatchStyle, SelectedFillStyle, this.clrFilling.Color));
 
         this.UpdateCustomRepresentation(false);
       }
       else
       {
-        h.ai equalItem = this.customItems.Find(item => item.Bo == this.currentObject);
+        ObjectRenderStyle equalItem = this.customItems.Find(item => item.Bo == this.currentObject);
         if (equalItem != null)
           this.customItems.Remove(equalItem);
         else
-          this.customItems.Add(new h.ai(this.currentObject, this.clrNew.Color, this.cbFillStyle.SelectedHatchStyle, SelectedFillStyle, this.clrFilling.Color));
+          this.customItems.Add(new ObjectRenderStyle(this.currentObject, this.clrNew.Color, this.cbFillStyle.SelectedHatchStyle, SelectedFillStyle, this.clrFilling.Color));
         this.UpdateCustomRepresentation(false);
       }
 
@@ -757,7 +757,7 @@ namespace Torvolio.CaltaRa
       }
       else
       {
-        h.ai equalItem = this.customItems.Find(item => item.Bo == e.Node.Tag);
+        ObjectRenderStyle equalItem = this.customItems.Find(item => item.Bo == e.Node.Tag);
         if (e.Node.Checked)
         {
           // During "select all" existing items take the current control values; a single check
@@ -766,7 +766,7 @@ namespace Torvolio.CaltaRa
             this.SyncSettings(equalItem, false);
 
           if (equalItem == null)
-            this.customItems.Add(new h.ai(e.Node.Tag as BaseObject, this.clrNew.Color, this.cbFillStyle.SelectedHatchStyle, SelectedFillStyle, this.clrFilling.Color));
+            this.customItems.Add(new ObjectRenderStyle(e.Node.Tag as BaseObject, this.clrNew.Color, this.cbFillStyle.SelectedHatchStyle, SelectedFillStyle, this.clrFilling.Color));
 
         }
 
@@ -831,7 +831,7 @@ namespace Torvolio.CaltaRa
           ICustom2DRepProvider c2drCur = curBaseObject as ICustom2DRepProvider;
           if (c2drCur != null && c2drCur.AllowDrawCustom)
           {
-            h.ai equalItem = this.customItems.Find(item => item.Bo.ObjectGuid == curBaseObject.ObjectGuid);
+            ObjectRenderStyle equalItem = this.customItems.Find(item => item.Bo.ObjectGuid == curBaseObject.ObjectGuid);
 
             c2drCur.DrawCustom = equalItem != null;
             if (equalItem != null)
@@ -859,7 +859,7 @@ namespace Torvolio.CaltaRa
       // the values just wait for the next check.
       if (this.customItems.Find(item => item.Bo.ObjectGuid == this.currentObject.ObjectGuid) == null) return;
 
-      foreach (h.ai item in this.customItems)
+      foreach (ObjectRenderStyle item in this.customItems)
       {
         if (item.Bo == this.currentObject)
         {

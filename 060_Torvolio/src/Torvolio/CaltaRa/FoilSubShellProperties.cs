@@ -7,7 +7,6 @@ using Infragistics.Win.UltraWinEditors;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
-using Torvolio.CyGUI.Common;
 using Torvolio.PrilaZo.Serialization;
 
 using ICyCloneable = Torvolio.PrilaZo.ICloneable;

@@ -1,7 +1,6 @@
 using System;
 using System.Resources;
 using Torvolio.PrilaZo.Globalization;
-using Torvolio.PrilaZo.Globalization.LanguageContainers;
 
 namespace Torvolio.CaltaRa
 {

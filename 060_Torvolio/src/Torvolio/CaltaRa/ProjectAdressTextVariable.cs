@@ -7,9 +7,9 @@ namespace Torvolio.CaltaRa
     /// <summary>
     /// Text variable for the project owner, planner and site address data.
     /// </summary>
-    class ProjectAdressTextVariable : TextVariable
+    class AECTextVariable : TextVariable
     {
-        public ProjectAdressTextVariable(string key, string name)
+        public AECTextVariable(string key, string name)
             : base(key, name)
         {
         }

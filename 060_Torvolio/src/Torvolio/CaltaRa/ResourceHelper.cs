@@ -3,6 +3,7 @@ using System.Resources;
 using System.Reflection;
 using System.Drawing;
 using Torvolio.PrilaZo.Globalization;
+using IResourceReader = Torvolio.PrilaZo.Globalization.IResourceReader;
 
 namespace Torvolio.CaltaRa
 {

@@ -63,7 +63,7 @@ namespace Torvolio.CaltaRa
             }
             catch (Exception e)
             {
-                CyUtil.Logging.Log(this, e);
+                PrilaZo.Logging.Log(this, e);
             }
 
             return false;
@@ -82,12 +82,12 @@ namespace Torvolio.CaltaRa
 	    {
             try
             {
-                if (comboBox == null || CyUtil.GlobalConfig.SolarConfig == null)
+                if (comboBox == null || PrilaZo.GlobalConfig.SolarConfig == null)
                     return;
 
                 comboBox.Items.Clear();
 
-                foreach (CyConfigCategory categoryLocale in CyUtil.GlobalConfig.SolarConfig.Categories)
+                foreach (CyConfigCategory categoryLocale in PrilaZo.GlobalConfig.SolarConfig.Categories)
                 {
                     SolarData solarData = new SolarData(categoryLocale.ItemName);
                     if (solarData.ReadFromConfig(categoryLocale))
@@ -98,7 +98,7 @@ namespace Torvolio.CaltaRa
             }
             catch (Exception e)
             {
-                CyUtil.Logging.Log(null, e);
+                PrilaZo.Logging.Log(null, e);
             }
 	    }
 	}

@@ -261,7 +261,7 @@ namespace Torvolio.CaltaRa
             }
             catch (Exception e)
             {
-                CyUtil.Logging.Log(this, e);
+                PrilaZo.Logging.Log(this, e);
             }
 
             return false;
@@ -275,10 +275,10 @@ namespace Torvolio.CaltaRa
 	    {
 	        try
 	        {
-	            CyConfigCategory localeCategory = CyUtil.GlobalConfig.SolarConfig.Categories[Locale];
+	            CyConfigCategory localeCategory = PrilaZo.GlobalConfig.SolarConfig.Categories[Locale];
 	            if (localeCategory == null)
 	            {
-                    CyUtil.Logging.Log(null, "No category found in 'solarConfig' for locale '" + Locale + "'");
+                    PrilaZo.Logging.Log(null, "No category found in 'solarConfig' for locale '" + Locale + "'");
 	                return false;
 	            }
 
@@ -286,14 +286,14 @@ namespace Torvolio.CaltaRa
 	            // An empty Reimbursement category counts as missing.
 	            if (reimbursementParentCategory == null || reimbursementParentCategory.Categories.Count == 0)
 	            {
-                    CyUtil.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + Locale + "'");
+                    PrilaZo.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + Locale + "'");
                     return false;
 	            }
 
                 CyConfigCategory reimbursementCategory = reimbursementParentCategory.Categories["General"];
                 if (reimbursementCategory == null)
 	            {
-                    CyUtil.Logging.Log(null, "No general data found in 'solarConfig' for locale '" + Locale + "'");
+                    PrilaZo.Logging.Log(null, "No general data found in 'solarConfig' for locale '" + Locale + "'");
                     return false;
 	            }
 
@@ -307,7 +307,7 @@ namespace Torvolio.CaltaRa
 	        }
             catch (Exception e)
             {
-                CyUtil.Logging.Log(this, e);
+                PrilaZo.Logging.Log(this, e);
             }
 
             return false;
@@ -322,29 +322,29 @@ namespace Torvolio.CaltaRa
 	    {
 	        try
 	        {
-	            if (comboBox == null || CyUtil.GlobalConfig.SolarConfig == null)
+	            if (comboBox == null || PrilaZo.GlobalConfig.SolarConfig == null)
 	                return;
 
 	            // The box is cleared before the locale checks, so an unknown or unregistered
 	            // locale leaves it empty. Without a SolarConfig it is left untouched.
 	            comboBox.Items.Clear();
-	            CyConfigCategory categoryLocale = CyUtil.GlobalConfig.SolarConfig.Categories[locale];
+	            CyConfigCategory categoryLocale = PrilaZo.GlobalConfig.SolarConfig.Categories[locale];
                 if (categoryLocale == null)
                 {
-                    CyUtil.Logging.Log(null, "No category found in 'solarConfig' for locale '" + locale + "'");
+                    PrilaZo.Logging.Log(null, "No category found in 'solarConfig' for locale '" + locale + "'");
                     return;
                 }
 	            Type localeType;
 	            if (!localDataTypes.TryGetValue(locale, out localeType))
 	            {
-	                CyUtil.Logging.Log(null, "No valid data type registered for locale '" + locale + "'");
+	                PrilaZo.Logging.Log(null, "No valid data type registered for locale '" + locale + "'");
                     return;
 	            }
 
 	            CyConfigCategory reimbursementCategory = categoryLocale.Categories["Reimbursement"];
 	            if (reimbursementCategory == null || reimbursementCategory.Categories.Count == 0)
 	            {
-                    CyUtil.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + locale + "'");
+                    PrilaZo.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + locale + "'");
                     return;
 	            }
 
@@ -359,7 +359,7 @@ namespace Torvolio.CaltaRa
             }
             catch (Exception e)
             {
-                CyUtil.Logging.Log(null, e);
+                PrilaZo.Logging.Log(null, e);
             }
 	    }
 
@@ -367,31 +367,31 @@ namespace Torvolio.CaltaRa
 	    {
             try
             {
-                if (CyUtil.GlobalConfig.SolarConfig == null)
+                if (PrilaZo.GlobalConfig.SolarConfig == null)
                     return null;
 
-                CyConfigCategory categoryLocale = CyUtil.GlobalConfig.SolarConfig.Categories[preferredLocale];
+                CyConfigCategory categoryLocale = PrilaZo.GlobalConfig.SolarConfig.Categories[preferredLocale];
                 // An unknown preferred locale falls back to the first locale category. The type is
                 // then looked up by that category's name.
-                if (categoryLocale == null && CyUtil.GlobalConfig.SolarConfig.Categories.Count > 0)
-                    categoryLocale = CyUtil.GlobalConfig.SolarConfig.Categories[0];
+                if (categoryLocale == null && PrilaZo.GlobalConfig.SolarConfig.Categories.Count > 0)
+                    categoryLocale = PrilaZo.GlobalConfig.SolarConfig.Categories[0];
                 if (categoryLocale == null)
                 {
-                    CyUtil.Logging.Log(null, "No category found in 'solarConfig' for locale '" + preferredLocale + "'");
+                    PrilaZo.Logging.Log(null, "No category found in 'solarConfig' for locale '" + preferredLocale + "'");
                     return null;
                 }
 
                 Type localeType;
                 if (!localDataTypes.TryGetValue(categoryLocale.ItemName, out localeType))
                 {
-                    CyUtil.Logging.Log(null, "No valid data type registered for locale '" + categoryLocale.ItemName + "'");
+                    PrilaZo.Logging.Log(null, "No valid data type registered for locale '" + categoryLocale.ItemName + "'");
                     return null;
                 }
 
                 CyConfigCategory reimbursementCategory = categoryLocale.Categories["Reimbursement"];
                 if (reimbursementCategory == null || reimbursementCategory.Categories.Count == 0)
                 {
-                    CyUtil.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + categoryLocale.ItemName + "'");
+                    PrilaZo.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + categoryLocale.ItemName + "'");
                     return null;
                 }
 
@@ -419,7 +419,7 @@ namespace Torvolio.CaltaRa
             }
             catch (Exception e)
             {
-                CyUtil.Logging.Log(null, e);
+                PrilaZo.Logging.Log(null, e);
             }
 
             return null;
@@ -433,22 +433,22 @@ namespace Torvolio.CaltaRa
 	    {
             try
             {
-                if (CyUtil.GlobalConfig.SolarConfig == null)
+                if (PrilaZo.GlobalConfig.SolarConfig == null)
                     return null;
 
-                CyConfigCategory categoryLocale = CyUtil.GlobalConfig.SolarConfig.Categories[locale];
-                if (categoryLocale == null && CyUtil.GlobalConfig.SolarConfig.Categories.Count > 0)
-                    categoryLocale = CyUtil.GlobalConfig.SolarConfig.Categories[0];
+                CyConfigCategory categoryLocale = PrilaZo.GlobalConfig.SolarConfig.Categories[locale];
+                if (categoryLocale == null && PrilaZo.GlobalConfig.SolarConfig.Categories.Count > 0)
+                    categoryLocale = PrilaZo.GlobalConfig.SolarConfig.Categories[0];
                 if (categoryLocale == null)
                 {
-                    CyUtil.Logging.Log(null, "No category found in 'solarConfig' for locale '" + locale + "'");
+                    PrilaZo.Logging.Log(null, "No category found in 'solarConfig' for locale '" + locale + "'");
                     return null;
                 }
 
                 CyConfigCategory reimbursementCategory = categoryLocale.Categories["Reimbursement"];
                 if (reimbursementCategory == null || reimbursementCategory.Categories.Count == 0)
                 {
-                    CyUtil.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + categoryLocale.ItemName + "'");
+                    PrilaZo.Logging.Log(null, "No reimbursement data found in 'solarConfig' for locale '" + categoryLocale.ItemName + "'");
                     return null;
                 }
 
@@ -462,7 +462,7 @@ namespace Torvolio.CaltaRa
             }
             catch (Exception e)
             {
-                CyUtil.Logging.Log(null, e);
+                PrilaZo.Logging.Log(null, e);
             }
 
             return null;

@@ -5,15 +5,12 @@ using System.Drawing.Imaging;
 
 using Torvolio.CyVisu;
 using Torvolio.CyCore;
-using Torvolio.CyVisu.EventArguments;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI;
 
 using Torvolio.CaltaRa.Model;
-using Torvolio.CyCore.Visu;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Localization;
 
 namespace Torvolio.CaltaRa
 {

@@ -11,7 +11,6 @@ namespace Torvolio.DalbeNia.ApartmentViews {
    using Torvolio.CyCore.Views;
    using Torvolio.DalbeNia.Resources;
    using Torvolio.CyMath;
-   using Torvolio.CyMath.Geometry;
    using Torvolio.PrilaZo;
 
    using Point3 = System.Drawing.Point;

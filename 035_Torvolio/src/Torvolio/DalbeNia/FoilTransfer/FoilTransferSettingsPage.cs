@@ -14,6 +14,7 @@ using System.Windows.Forms;
 using AECResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 using Application = Torvolio.CyCore.Application;
 using Document = Torvolio.CyCore.Document;
+using TransferConfig = DocumentDialogs.FoilTransferData;
 
 namespace Torvolio.DalbeNia.FoilTransfer {
     /// <summary>
@@ -134,11 +135,11 @@ namespace Torvolio.DalbeNia.FoilTransfer {
             // Reentry guard: the page writes to its controls while this flag is set, and those
             // writes must not be read back.
             if (updatingDialogData) {
-                return UpdateDialogDataResult.Nothing;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             if (_dialogData == null) {
-                return UpdateDialogDataResult.SilentError;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             updatingDialogData = true;
@@ -167,12 +168,12 @@ namespace Torvolio.DalbeNia.FoilTransfer {
                     }
                 }
 
-                result = UpdateDialogDataResult.DialogDataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else {
                 txtCopyFoil.Text = _dialogData.TargetFoil != null ? _dialogData.TargetFoil.Name : string.Empty;
                 chkOnlySelected.Checked = _dialogData.CopyOnlySelected;
-                result = UpdateDialogDataResult.ManagementDataUpdated;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
 
             updatingDialogData = false;

@@ -1,20 +1,20 @@
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.UndoRedo;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
 using System;
 
-namespace Brivelin.CyAEC.Mirror
+namespace Torvolio.CaltaRa.Mirror
 {
 	/// <summary>
 	/// Mirror tool that, when copying, clones elements together with their child elements.
 	/// </summary>
 	public class ToolMirrorAECElement : ToolMirror
 	{
-		public ToolMirrorAECElement(IViewMap viewMap, Document doc, BFoil foil, Brivelin.CyCore.Cursors.Cursor cursor, bool atAxis, bool createCopy)
+		public ToolMirrorAECElement(IViewMap viewMap, Document doc, BFoil foil, Torvolio.CyCore.Cursors.Cursor cursor, bool atAxis, bool createCopy)
 			: base(viewMap, doc, foil, cursor, atAxis, createCopy)
 		{
 		}
@@ -48,7 +48,7 @@ namespace Brivelin.CyAEC.Mirror
 						if (cloneable is AECElement aECElement)
 						{
 							AECElement aECElement2 = (AECElement)(object)baseObject;
-							foreach (Brivelin.CyAEC.Elements.IAECElement child in aECElement.Children)
+							foreach (Torvolio.CaltaRa.Elements.IAECElement child in aECElement.Children)
 							{
 								AECElement aECElement3 = (AECElement)((ICloneable)child).Clone();
 								aECElement2.AddChildElement(aECElement3, visualize: false);
@@ -56,14 +56,14 @@ namespace Brivelin.CyAEC.Mirror
 							}
 						}
 					}
-					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Move, Brivelin.CyCore.ResourceHelper.GetString("strInsertMirroredObject"));
+					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Move, Torvolio.CyCore.ResourceHelper.GetString("strInsertMirroredObject"));
 					if (!atAxis)
 					{
 						// The mirrored copies, including children, go to the copy buffer and are
 						// not inserted into the document.
 						document.MirrorObjects(baseObjectCollList, center, Axis, mirrorCopy: true);
-						Brivelin.CyCore.Application.CopyBuffer.Clear();
-						Brivelin.CyCore.Application.CopyBuffer.AddRange(baseObjectCollList);
+						Torvolio.CyCore.Application.CopyBuffer.Clear();
+						Torvolio.CyCore.Application.CopyBuffer.AddRange(baseObjectCollList);
 					}
 					else
 					{

@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa.Collections
 	/// Specialized list of AEC elements.
 	/// </summary>
 	[Serializable()]
-	public class AECElementList : Torvolio.CaltaRa.Collections.IAECElementList
+	public class AECElementList : Torvolio.CaltaRa.Collections.IAECElementList, IList, ICollection, IEnumerable, ICloneable
 	{
 		#region Private Data Class
 
@@ -1145,7 +1145,7 @@ namespace Torvolio.CaltaRa.Collections
 		#region Sealed Enumerator Class
 
 		[Serializable()]
-		private sealed class Enumerator : IAECElementEnumerator
+		private sealed class Enumerator : IAECElementEnumerator, IEnumerator
 		{
 			private readonly Data saved_data;
 			private int savedVersion;

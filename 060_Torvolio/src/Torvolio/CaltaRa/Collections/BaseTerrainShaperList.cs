@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa.Collections
 	/// Сollection of BaseTerrainShaper objects
 	/// </summary>
 	[Serializable]
-	public class BaseTerrainShaperList: IBaseTerrainShaperList
+	public class BaseTerrainShaperList: IBaseTerrainShaperList, System.Collections.IList, System.Collections.ICollection, System.Collections.IEnumerable, ICloneable
 	{
 		#region construction
 		/// <summary>
@@ -968,7 +968,7 @@ namespace Torvolio.CaltaRa.Collections
 		/// Takes a snapshot of Count when it is created; _endIx is where enumeration stops.
 		/// </summary>
 		[Serializable]
-		private sealed class Enumerator: IBaseTerrainShaperEnumerator
+		private sealed class Enumerator: IBaseTerrainShaperEnumerator, System.Collections.IEnumerator
 		{
 			private readonly Data _data;
 			private int _endIx;

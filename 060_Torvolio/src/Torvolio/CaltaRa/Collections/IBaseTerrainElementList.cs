@@ -6,7 +6,7 @@ namespace Torvolio.CaltaRa.Collections
 	/// Typed list contract for terrain elements; IsFixedSize and IsReadOnly tell callers whether
 	/// Add, Insert and Remove may be used.
 	/// </summary>
-	public interface IBaseTerrainElementList : IBaseTerrainElementCollection
+	public partial interface IBaseTerrainElementList : IBaseTerrainElementCollection
 	{
 		bool IsFixedSize { get; }
 

@@ -5,7 +5,7 @@ namespace Torvolio.CaltaRa.Collections
 	/// <summary>
 	/// Typed list contract for walls, built on IBaseWallCollection and shaped like IList.
 	/// </summary>
-	public interface IBaseWallList : IBaseWallCollection
+	public partial interface IBaseWallList : IBaseWallCollection
 	{
 		bool IsFixedSize { get; }
 

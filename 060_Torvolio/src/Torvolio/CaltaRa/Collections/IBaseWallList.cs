@@ -3,7 +3,7 @@ namespace Torvolio.CaltaRa.Collections
     /// <summary>
     /// A wall collection that can also hand out an independent copy of its walls.
     /// </summary>
-    public  interface IBaseWallList: IBaseWallCollection
+    public partial interface IBaseWallList: IBaseWallCollection
     {
         /// <summary>
         /// Returns a new list whose walls are clones of the originals.

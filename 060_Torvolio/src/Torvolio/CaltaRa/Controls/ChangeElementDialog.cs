@@ -1,7 +1,6 @@
 using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Functions.Numeric;
 using Torvolio.CyCore;
 
 namespace Torvolio.CaltaRa.Controls

@@ -11,7 +11,7 @@ using Torvolio.Preview;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyGUI.Sketches;
 using Torvolio.CyMath;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 
 namespace Torvolio.CaltaRa.Controls
 {

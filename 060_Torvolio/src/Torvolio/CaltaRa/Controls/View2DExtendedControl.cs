@@ -7,15 +7,12 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
-using Torvolio.CyCore.Utils;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Utils;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.PrilaZo.Win32;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.UI;
 
 namespace Torvolio.CaltaRa.Controls
 {

@@ -5,16 +5,13 @@ using System.Linq;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base.Properties;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Groups;
 using Torvolio.CyCore.Text;
-using Torvolio.CyCore.UndoRedo.Actions;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.V3D;
 using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyGUI.Base.Visu.Viewer;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -22,22 +19,16 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
-using Torvolio.CySolid.Visu;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu.Public;
 
-using Torvolio.CaltaRa.Attributes;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Events;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Properties;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.CyCore.Collections.Tags;
 
 using Torvolio.CyCore.Materials;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Visitor;
 using Torvolio.CyGUI.Base;
 
 namespace Torvolio.CaltaRa.Elements

@@ -6,18 +6,14 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Properties;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Hotspots;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;
 using Torvolio.CyRoof.Elements;
-using Torvolio.CyRoof.Properties;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
-using Torvolio.CySolid.Geometry3Pl;
 using Torvolio.PrilaZo;
 
 namespace Torvolio.CaltaRa.Elements

@@ -18,8 +18,6 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Pages;
-using Torvolio.CaltaRa.Pages.CeilingPages;
 using Torvolio.CaltaRa.Elements.Ceiling;
 using Torvolio.CaltaRa.Elements.Layer;
 using System.Linq;

@@ -55,7 +55,7 @@ namespace Torvolio.CaltaRa.Elements
 
         #region Member
 
-        private CyAEC.Model.BStory assignedStory;
+        private CaltaRa.Model.BStory assignedStory;
         private readonly Guid assignedStoryGuid;
         private readonly GuidCollList storyGuids = new GuidCollList();
 

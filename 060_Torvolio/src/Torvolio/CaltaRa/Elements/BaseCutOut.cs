@@ -11,7 +11,6 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyGUI.Base;
-using Torvolio.CaltaRa.Constraints;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Wall;
 

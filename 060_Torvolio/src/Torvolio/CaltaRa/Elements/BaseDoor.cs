@@ -8,7 +8,6 @@ using System.Windows.Forms;
 
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Resources;
-using Torvolio.CaltaRa.Model.Cuttings;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements.Openings;
@@ -34,13 +33,11 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Drawing;
 using Torvolio.CyVisu.Collections;
 
 using Torvolio.CySolid;
 
-using CyCatalog.DataTypes;
-using CyCatalog;
+using Torvolio.CyCatalog;
 
 namespace Torvolio.CaltaRa.Elements
 {

@@ -1597,7 +1597,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				catch (Exception e2)
 				{
-					Logging.Log(this, "ParentStory", e2, LoggingType.Status);
+					Logging.Log(this, "ParentStory", e2, LoggingType.Information);
 					return null;
 				}
 			}
@@ -1612,7 +1612,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				catch (Exception e2)
 				{
-					Logging.Log(this, "ParentStory", e2, LoggingType.Status);
+					Logging.Log(this, "ParentStory", e2, LoggingType.Information);
 				}
 			}
 		}

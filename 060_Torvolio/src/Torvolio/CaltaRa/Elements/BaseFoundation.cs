@@ -9,7 +9,6 @@ using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.V3D;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Visu;
 
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Base;
@@ -18,7 +17,7 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Foundation;

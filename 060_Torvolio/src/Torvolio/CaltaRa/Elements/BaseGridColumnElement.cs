@@ -2,8 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Elements.Grids;
 using Torvolio.CaltaRa.Elements.Surfaces;
-using Torvolio.CaltaRa.Elements.Wall.BallLayers;
-using Torvolio.CaltaRa.Repository;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Editing;
@@ -11,27 +9,19 @@ using Torvolio.CyCore.Grids;
 using Torvolio.CyCore.Properties;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.UserInterface;
-using Torvolio.CyGUI.UserInterface.Editors;
-using Torvolio.CyGUI.UserInterface.Editors.CyAttributeEditors;
 using Torvolio.CyGUI.Windows;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.Surfaces;
-using Torvolio.CyMath.StaticMathLib;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Geo3D;
-using Torvolio.CyVisu.VisuMaterialTools;
 using BasePropertiesCollList = Torvolio.CyCore.Collections.BasePropertiesCollList;
 
 using UInt32 = System.UInt32;
 using JoinStyle = Torvolio.CyMath.Geo2D.JoinStyle;
-using UserInterfaceStrings = Torvolio.CaltaRa.Resources.UserInterfaceStrings;
 
 namespace Torvolio.CaltaRa.Elements {
     /// <summary>

@@ -12,15 +12,12 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.Transaction;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.PrilaZo;
 
 using Torvolio.CaltaRa.Elements.Grids;
 using Torvolio.CaltaRa.Elements.Surfaces;
 using Torvolio.CaltaRa.Elements.Openings;
-using Torvolio.CaltaRa.Elements.SurfaceIntersection;
-using Torvolio.CyCore.Transform;
 
 namespace Torvolio.CaltaRa.Elements
 {

@@ -16,7 +16,6 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
-using Infragistics.Win.UltraWinMaskedEdit;
 using Torvolio.CaltaRa.Model;
 using PlaneType = Torvolio.CyMath.Util.PlaneType;
 using AxisType = Torvolio.CyMath.Util.AxisType;

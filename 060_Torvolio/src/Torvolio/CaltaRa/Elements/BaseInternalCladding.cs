@@ -4,56 +4,29 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Runtime.Serialization;
 
-using Torvolio.CaltaRa.Connections.Walls;
-using Torvolio.CaltaRa.Connections.Openings;
-using Torvolio.CaltaRa.Connections.Slabs;
-using Torvolio.CaltaRa.Connections.InsertObjects;
-using Torvolio.CaltaRa.Connections.Rooms;
-using Torvolio.CaltaRa.Constructions.Intersections;
-using Torvolio.CaltaRa.Elements.GenericWall;
 using Torvolio.CaltaRa.Elements.Layer;
-using Torvolio.CaltaRa.Elements.Opening;
-using Torvolio.CaltaRa.InsertObjects;
-using Torvolio.CaltaRa.InsertObjects.Windows;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Natives;
-using Torvolio.CaltaRa.Professions;
 
-using Torvolio.CaltaRa.Elements.AddOns;
 
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Associations;
 using Torvolio.CyCore.Events;
-using Torvolio.CyCore.ExportCore;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.FieldTemplates;
-using Torvolio.CyGUI.GraphicalElements;
-using Torvolio.CyGUI.PlugIn;
-using Torvolio.CyGUI.UndoRedoHelper.Command;
-using Torvolio.CyGUI.UndoRedoHelper.CommandSupplying;
 using Torvolio.CyMath;
-using Torvolio.CyMath.Arith.Unit;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
-using Torvolio.CyMath.Plane;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyRoof;
 using Torvolio.CySolid;
-using Torvolio.CySolid.EventArguments;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyVisu.Public;
-using Torvolio.SolverRelease;
-using ApUtil;
-using Torvolio.PrilaZo.InteractionTracing;
 
-using Torvolio.CaltaRa.Elements.AddOns.EnergyCenter;
 namespace Torvolio.CaltaRa.Elements
 {
 	[Serializable]
@@ -272,7 +245,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				else
 				{
-					room.wi(this);
+					room.SetCladding(this);
 				}
 			}
 			CladdingProps.Material.UpdateVisuMaterials(visualizationMaterials);

@@ -6,16 +6,12 @@ using Torvolio.CaltaRa.Visitor;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Events;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.KE;
-using Torvolio.CyCore.MP;
-using Torvolio.CyCore.Position;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyCore.AEC;
 using Torvolio.CyCore.Collections;
 
 namespace Torvolio.CaltaRa.Elements

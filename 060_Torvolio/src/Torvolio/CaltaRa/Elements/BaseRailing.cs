@@ -12,7 +12,7 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Collections;
@@ -21,7 +21,6 @@ using Torvolio.PrilaZo.Attributes;
 using Path = System.IO.Path;
 using Application = Torvolio.CyCore.Application;
 using Torvolio.CySolid;
-using Torvolio.CyMath.Profiles;
 using Torvolio.CySolid.Collections;
 using Torvolio.CaltaRa.Elements.Railing;
 using Torvolio.CaltaRa.Model;
@@ -209,7 +208,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
                 
                 // Pole aus CYG laden
-                if (defaultSegment.Pole.ProfileType == ProfileType.FromObjectFile)
+                if (defaultSegment.Pole.ProfileType == ProfileType.Object3D)
                 {
                     ISceneNode poleNode = defaultSegment.Pole.LoadPoleNode(defaultSegment.SegmentLine, false);
                     if (poleNode != null)
@@ -228,7 +227,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
                 if (defaultSegment.Filling.FillingType == FillingType.Grid || defaultSegment.Filling.FillingType == FillingType.Horizontal)
                 {
-                    if (defaultSegment.Filling.VerticalGrid.ProfileType == ProfileType.FromObjectFile)
+                    if (defaultSegment.Filling.VerticalGrid.ProfileType == ProfileType.Object3D)
                     {
                         if (defaultSegment.UserChanged || // Alle Stäbe benutzerdefiniert,Aber das übergebene Material steht
                             // auf Default Material. Also muss...
@@ -251,7 +250,7 @@ namespace Torvolio.CaltaRa.Elements
 
                 if (defaultSegment.Filling.FillingType == FillingType.Grid || defaultSegment.Filling.FillingType == FillingType.Vertical)
                 {
-                    if (defaultSegment.Filling.HorizontalGrid.ProfileType == ProfileType.FromObjectFile)
+                    if (defaultSegment.Filling.HorizontalGrid.ProfileType == ProfileType.Object3D)
                     {
                         foreach (ISceneNode node in defaultSegment.LoadStabs(true, null, props.PlaneType, defaultSegment.SegmentLine.p1.z, props.WithHandrail, changeScale))
                             transferNode.AddChild(node);
@@ -713,7 +712,7 @@ namespace Torvolio.CaltaRa.Elements
                             sweepPoly.FirstPoint.z = sweepPoly.LastPoint.z;
                     }
 
-                    if (vGrid.ProfileType != ProfileType.FromObjectFile)
+                    if (vGrid.ProfileType != ProfileType.Object3D)
                     {
                         solids.AddRange(vGrid.BuildHorizontalBars(centerLine, position, !(props.PlaneType == PathPlaneType.FollowTerrain)));
                     }
@@ -814,7 +813,7 @@ namespace Torvolio.CaltaRa.Elements
                         sweepPoly.Extend(-offsetX, -offsetX);
                         sweepPoly = vGrid.GetHorizontalSweepPath(centerLine, swapUpDown, false, position, false);
 
-                        if (sweepPoly != null && vGrid.ProfileType != ProfileType.FromObjectFile)
+                        if (sweepPoly != null && vGrid.ProfileType != ProfileType.Object3D)
                         {
                             foreach (double value in vGrid.BarPositions)
                             {
@@ -842,7 +841,7 @@ namespace Torvolio.CaltaRa.Elements
             // Poles are built when poles are enabled or this segment places a pole at either end.
             if ((props.PoleOptions.HasFlag(PoleSettings.WithPoles)||leftPole||rightPole) && !(props.UseSegmentObject3D))
             {
-                if (segment.Pole != null && segment.Pole.ProfileType != ProfileType.FromObjectFile)
+                if (segment.Pole != null && segment.Pole.ProfileType != ProfileType.Object3D)
                 {
                     Poly3 poleBox = new Poly3(segment.Pole.GetProfilePoly(false));
                     poleBox.RemoveDuplicates();
@@ -908,19 +907,19 @@ namespace Torvolio.CaltaRa.Elements
                         Poly2 baseBox = new Poly2(poleBox, AxisType.Z);
                         switch (segment.Pole.BaseType)
                         {
-                            case ProfileType.Rectangle:
+                            case ProfileType.Rect:
                                 baseBox = new Rect2(new Vector2(-box.x / 2, -box.y / 2), box.x, box.y).CreatePolygon();
                                 if (!segment.Pole.FixedAtWall)
                                     baseBox.Translate(new Vector2(poleBox.GetCenter()));
                                 break;
-                            case ProfileType.Ellipse:
+                            case ProfileType.Circle:
                                 baseBox = new Ellipse2(segment.Pole.FixedAtWall ?
                                     new Vector2() : baseBox.GetCenter(), box.x / 2, box.y / 2).Discretize(32, true);
                                 baseBox.RemoveDuplicates();
                                 baseBox.RemoveUnnecessaryPoints();
                                 baseBox.Closed = true;
                                 break;
-                            case ProfileType.Polygon:
+                            case ProfileType.Profile2:
                                 break;
                         }
                         baseBox.Winding = CyMath.Util.WindingRule.Clockwise;
@@ -1483,7 +1482,7 @@ namespace Torvolio.CaltaRa.Elements
                                     ((segment.Filling.FillingType == FillingType.Vertical)) ?
                                     props.DefaultSegment.Filling.HorizontalGrid : null;
 
-                                if (vert != null && vert.ProfileType == ProfileType.FromObjectFile)
+                                if (vert != null && vert.ProfileType == ProfileType.Object3D)
                                 {
                                     if (vBase != null && vBase.ObjectFile != null)
                                         if (segment.UserChanged || // Alle Stäbe benutzerdefiniert,Aber das übergebene Material steht
@@ -1513,7 +1512,7 @@ namespace Torvolio.CaltaRa.Elements
                                 leftPole = segment.PlacePole(props.PoleOptions, props.Path.Count, true, props.PoleOffset > 0.00001);
                                 rightPole = segment.PlacePole(props.PoleOptions, props.Path.Count, false, props.PoleOffset > 0.00001);
 
-                                if ((props.PoleOptions.HasFlag(PoleSettings.WithPoles)||rightPole|leftPole) && segment.Pole.ProfileType == ProfileType.FromObjectFile)
+                                if ((props.PoleOptions.HasFlag(PoleSettings.WithPoles)||rightPole|leftPole) && segment.Pole.ProfileType == ProfileType.Object3D)
                                 {
                                     ISceneNode poleNode = null;
                                     //Pole + Pole-Base  - laden
@@ -1948,9 +1947,9 @@ namespace Torvolio.CaltaRa.Elements
             {
                 foreach (RailingSegment segment in segSeq)
                 {
-                    if (segment.Filling.HorizontalGrid.ProfileType != ProfileType.FromObjectFile)
+                    if (segment.Filling.HorizontalGrid.ProfileType != ProfileType.Object3D)
                         segment.Filling.HorizontalGrid.ObjectFile = segment.Filling.HorizontalGrid.DefaultObjectFile;
-                    if (segment.Filling.VerticalGrid.ProfileType != ProfileType.FromObjectFile)
+                    if (segment.Filling.VerticalGrid.ProfileType != ProfileType.Object3D)
                         segment.Filling.VerticalGrid.ObjectFile = segment.Filling.VerticalGrid.DefaultObjectFile;
 
 
@@ -1959,7 +1958,7 @@ namespace Torvolio.CaltaRa.Elements
                         segment.Filling.VerticalGrid : segment.Filling.HorizontalGrid;
 
 
-                    if (vert != null && vert.ProfileType == ProfileType.FromObjectFile && !File.Exists(vert.ObjectFile))
+                    if (vert != null && vert.ProfileType == ProfileType.Object3D && !File.Exists(vert.ObjectFile))
                         vert.ObjectFile = vert.ObjectFile;
 
                     if (RailingProps.UseSegmentObject3D && !File.Exists(RailingProps.ObjFile))

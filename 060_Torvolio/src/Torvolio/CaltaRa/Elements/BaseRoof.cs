@@ -10,24 +10,17 @@ using Torvolio.CyCore;
 using Torvolio.CaltaRa;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.UserInterface;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Openings;
 using Torvolio.CyRoof;
 
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore.Collections;
 
-using Torvolio.CyVisu.Visualize;
-using Torvolio.CyVisu.Clip;
-using Torvolio.CyVisu.Lib3D;
-using Torvolio.CyVisu.Visualize.RCGlNodes;
 
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
 
 using Torvolio.CySolid;
-using Torvolio.CySolid.Glue;
 
 namespace Torvolio.CaltaRa.Elements
 {

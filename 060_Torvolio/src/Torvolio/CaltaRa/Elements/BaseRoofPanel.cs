@@ -18,12 +18,8 @@ using static Torvolio.CyMath.Util;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.DXF;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Model;
 using Torvolio.CyCore.Quantities;
-using Torvolio.CyCore.REM;
-using Torvolio.CyCore.RenderContexts;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.V3D;
@@ -886,7 +882,7 @@ namespace Torvolio.CaltaRa.Elements
 					}
 					catch (Exception exception)
 					{
-						Logging.Log(null, "ReadRoofPanelChunkFromSceneNode", exception.ToString(), LoggingType.Exception);
+						Logging.Log(null, "ReadRoofPanelChunkFromSceneNode", exception.ToString(), LoggingType.ExceptionCaught);
 					}
 				}
 			}

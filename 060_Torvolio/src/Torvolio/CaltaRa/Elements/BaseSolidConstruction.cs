@@ -34,9 +34,6 @@ using CyHLF = Torvolio.PrilaZo.IO.TorvolioChunkIDs;
 namespace Torvolio.CaltaRa.Elements
 {
     using SolidConstruction;
-    using Graphics;
-    using Relationships;
-    using Torvolio.CaltaRa.Columns;
 
     [Serializable()]
     [ClassVersion(105)]
@@ -818,7 +815,7 @@ namespace Torvolio.CaltaRa.Elements
 
                 // A mesh opening's file name is resolved against the default scene path, while a
                 // classic opening already stores its object file path.
-                string scFilename = enhancedOpening != null ? IOManager.IORegistry[CyUtil.IO.CyFileType.Scene].DefaultPaths.GetAbsolutePath(enhancedOpening.Filename) : opening.OpeningObjectProps.ObjectFile;
+                string scFilename = enhancedOpening != null ? IOManager.IORegistry[PrilaZo.IO.CyFileType.Scene].DefaultPaths.GetAbsolutePath(enhancedOpening.Filename) : opening.OpeningObjectProps.ObjectFile;
 
                 BaseOpeningElementContour newOpeningOutline = null;
 

@@ -10,9 +10,7 @@ using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Page;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Visualization;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
@@ -166,13 +164,13 @@ namespace Torvolio.CaltaRa.Elements {
 			} else if ((eventArgs.Description == BaseObjectEventDescription.ElementMove) || (eventArgs.Description == BaseObjectEventDescription.ElementCopy)) {
 				SolidSubtractionProperties subtractionProps = SolidProps;
 				if (subtractionProps != null) {
-					subtractionProps.ckj(eventArgs);
+					subtractionProps.OnParentUpdatedEventHandler(eventArgs);
 				}
 				UpdateDetectionArgs();
 			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMove) || (eventArgs.Description == BaseObjectEventDescription.ObjectCopy)) {
 				SolidSubtractionProperties subtractionProps = SolidProps;
 				if (subtractionProps != null) {
-					subtractionProps.ckk(eventArgs);
+					subtractionProps.OnChildChangedEventHandler(eventArgs);
 				}
 			} else if ((eventArgs.Description == BaseObjectEventDescription.ModifyElementMove) || (eventArgs.Description == BaseObjectEventDescription.ModifyElementScale) || (eventArgs.Description == BaseObjectEventDescription.ElementPlace) || (eventArgs.Description == BaseObjectEventDescription.ElementRotate) || (eventArgs.Description == BaseObjectEventDescription.ElementReferenceChanged) || (eventArgs.Description == BaseObjectEventDescription.ElementTransform) || (eventArgs.Description == BaseObjectEventDescription.ElementTransformed)) {
 				UpdateDetectionArgs();

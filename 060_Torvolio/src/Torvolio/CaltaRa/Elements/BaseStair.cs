@@ -75,7 +75,7 @@ namespace Torvolio.CaltaRa.Elements
             this.visualizationMaterials.Clear();
             properties.Materials.InstantiateVisuMaterials(true);
             properties.Materials.UpdateVisuMaterials(this.visualizationMaterials);
-            properties.ccr();
+            properties.SetMaterial();
             this.UpdateStair();
         }
 
@@ -345,7 +345,7 @@ namespace Torvolio.CaltaRa.Elements
                         }
                         new StairReplacementDraw(viewMan, 
                                                  this, 
-                                                 this._stairModel).cix(polys);
+                                                 this._stairModel).Insert2DRepReplacementViewTypes(polys);
                         return;
                     }
                     LineProperties drawProps = LineProperties.Default;
@@ -813,7 +813,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public HAlignment GetAutoHAlign(int childTextIndex)
         {
-            return HAlignment.HACenter;
+            return HAlignment.Center;
         }
 
         public VAlignment GetAutoVAlign(int childTextIndex)

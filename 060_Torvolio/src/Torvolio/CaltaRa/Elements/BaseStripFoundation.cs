@@ -22,7 +22,6 @@ using Torvolio.CaltaRa.Elements.Foundation;
 
 using Torvolio.CyCore.Grids;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.CaltaRa.Elements.Component;
 
 namespace Torvolio.CaltaRa.Elements
 {

@@ -5,7 +5,6 @@ namespace Torvolio.CaltaRa.Elements
     using Torvolio.CaltaRa.Model;
     using Torvolio.CyCore;
     using Torvolio.CyCore.Collections;
-    using Torvolio.CyCore.ContextMenus;
     using Torvolio.CyCore.Events;
     using Torvolio.CyCore.Hatchures;
     using Torvolio.CyCore.Tools;
@@ -18,6 +17,7 @@ namespace Torvolio.CaltaRa.Elements
     using Torvolio.CyRoof;
     using Torvolio.CySolid;
     using Torvolio.PrilaZo;
+    using Torvolio.PrilaZo.Attributes;
     using Torvolio.CyVisu.Public;
     using System;
     using System.Collections;

@@ -7,23 +7,17 @@ namespace Torvolio.CaltaRa.Elements
 	using System.Runtime.Serialization;
 
 	using Torvolio.PrilaZo;
-	using Torvolio.PrilaZo.Assert;
 	using Torvolio.PrilaZo.Attributes;
 	using Torvolio.PrilaZo.Collections;
-	using Torvolio.PrilaZo.Timing;
-	using Torvolio.PrilaZo.Persistence;
 	using Torvolio.CyMath;
 	using Torvolio.CyMath.Collections;
 	using Torvolio.CyMath.Geo2D;
 	using Torvolio.CyMath.Geo3D;
 	using Torvolio.CyVisu.Base;
-	using Torvolio.CyVisu.Nodes;
 	using Torvolio.CySolid;
-	using Torvolio.CySolid.PolySolid;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyCore;
 	using Torvolio.CyCore.Attributes;
-	using Torvolio.CyCore.Attributes.Layout;
 	using Torvolio.CyCore.Editing.AssignProperties;
 	using Torvolio.CyCore.Tools;
 	using Torvolio.CyCore.Quantities;
@@ -33,11 +27,10 @@ namespace Torvolio.CaltaRa.Elements
 	using Torvolio.CaltaRa.Collections;
 	using Torvolio.CaltaRa.Model;
 	using Forms = System.Windows.Forms;
+	using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 	using Torvolio.CaltaRa.Controls;
-	using Torvolio.CaltaRa.Reports;
 	using Torvolio.CaltaRa.Elements.Layer;
 	using Torvolio.CaltaRa.Resources;
-	using Torvolio.CaltaRa.Detailing;
 
 	public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureIntersectionLinesProvider,
 		IVolumeProvider, IAreaProvider, IChooseTargetOptionsProvider, ICustomTaskProvider, IReshapeable, ISnapable
@@ -559,7 +552,7 @@ namespace Torvolio.CaltaRa.Elements
 					lateralMatID = wallprops.Materials[2].VisuMaterialIndex;
 			}
 
-			bpf = new SegmentMatIDs();
+			segmentMatIDs = new SegmentMatIDs();
 
 			BuildPrimalGeometry(false);
 			ConstructSolidGeometry();
@@ -613,7 +606,7 @@ namespace Torvolio.CaltaRa.Elements
 					lateralMatID = wallProps.Materials[2].VisuMaterialIndex;
 			}
 
-			bpf = new SegmentMatIDs();
+			segmentMatIDs = new SegmentMatIDs();
 			BuildPrimalGeometry(false);
 		}
 		/// <summary>
@@ -636,14 +629,14 @@ namespace Torvolio.CaltaRa.Elements
 			wallSides = new WallSideArray( source.wallSides );
 			wallSides.Owner = this;
 
-			bpm = source.FixedIntersectedWallBeginning;
-			bpn = source.FixedIntersectedWallEnd;
+			beginningWall = source.FixedIntersectedWallBeginning;
+			endingWall = source.FixedIntersectedWallEnd;
 
 			topMatID = source.topMatID;
 			bottomMatID = source.bottomMatID;
 			lateralMatID = source.lateralMatID;
 
-			bpf = new SegmentMatIDs( source.bpf );
+			segmentMatIDs = new SegmentMatIDs( source.segmentMatIDs );
 
 			intersectedWalls = new ArrayList();
 
@@ -667,22 +660,22 @@ namespace Torvolio.CaltaRa.Elements
 			while(seInfoEnum.MoveNext())
 			{
 				// The older name "InnerMatIDs" may hold either a plain ArrayList or SegmentMatIDs.
-				// With an ArrayList, bpf starts empty.
+				// With an ArrayList, segmentMatIDs starts empty.
 				if( string.CompareOrdinal( seInfoEnum.Name, "InnerMatIDs" ) == 0 )
 				{
 					if(seInfoEnum.ObjectType == typeof(System.Collections.ArrayList))
 					{
 						bpe = (System.Collections.ArrayList)seInfoEnum.Value;
-						bpf = new SegmentMatIDs();
+						segmentMatIDs = new SegmentMatIDs();
 					}
 					else if(seInfoEnum.ObjectType == typeof(SegmentMatIDs))
 					{
-						bpf = (SegmentMatIDs) seInfoEnum.Value;
+						segmentMatIDs = (SegmentMatIDs) seInfoEnum.Value;
 					}
 				}
 				else if( string.CompareOrdinal( seInfoEnum.Name, "SegmentMatIDs" ) == 0 )
 				{
-					bpf = (SegmentMatIDs) seInfoEnum.Value;
+					segmentMatIDs = (SegmentMatIDs) seInfoEnum.Value;
 				}
 
 				else if( string.CompareOrdinal( seInfoEnum.Name, "Innerpoly" ) == 0 )
@@ -712,20 +705,20 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				try
 			    {
-					bpo = (Guid)info.GetValue("FixedIntersectedWallBeginning", typeof(Guid));
-					bpp = (Guid)info.GetValue("FixedIntersectedWallEnd", typeof(Guid));
+					beginningWallGuid = (Guid)info.GetValue("FixedIntersectedWallBeginning", typeof(Guid));
+					endingWallGuid = (Guid)info.GetValue("FixedIntersectedWallEnd", typeof(Guid));
 			    }
          		catch(SerializationException exc)
 			    {
                     Logging.Log(this, "Deserialization constructor", exc.Message, LoggingType.Error);
-					bpo = Guid.Empty;
-					bpp = Guid.Empty;
+					beginningWallGuid = Guid.Empty;
+					endingWallGuid = Guid.Empty;
 			    }
 			}
 			else
 			{
-				bpo = Guid.Empty;
-				bpp = Guid.Empty;
+				beginningWallGuid = Guid.Empty;
+				endingWallGuid = Guid.Empty;
 			}
 			intersectedWalls = new System.Collections.ArrayList();
 		}
@@ -888,13 +881,13 @@ namespace Torvolio.CaltaRa.Elements
 		}
 		public BaseWall FixedIntersectedWallBeginning
 		{
-			get{ return bpm; }
-			set{ bpm = value; }
+			get{ return beginningWall; }
+			set{ beginningWall = value; }
 		}
 		public BaseWall FixedIntersectedWallEnd
 		{
-			get{ return bpn; }
-			set{ bpn = value; }
+			get{ return endingWall; }
+			set{ endingWall = value; }
 		}
 		/// <summary>
 		/// Gets or sets whether the top view edges will be shown.

@@ -9,7 +9,7 @@ using CyVisu = Torvolio.CyVisu;
 using CySolid = Torvolio.CySolid;
 using CyCore = Torvolio.CyCore;
 using CaltaRa = Torvolio.CaltaRa;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 
 namespace Torvolio.CaltaRa.Elements
 {
@@ -249,7 +249,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 				return;
 
 			// There is nothing to remap when neither reference is set.
-			if(bpm==null && bpn==null)
+			if(beginningWall==null && endingWall==null)
 				return;
 
 			// If this wall is one of the deleted objects, its own references are left as they are.
@@ -270,16 +270,16 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 
 				if(orig!=null && clone!=null)
 				{
-					// After an undone delete, a bpm or bpn that still points at a deleted original
+					// After an undone delete, a beginningWall or endingWall that still points at a deleted original
 					// is moved to its clone. This keeps the reference on an object that is
 					// actually in the document.
-					if(bpm ==orig)
+					if(beginningWall ==orig)
 					{
-						bpm =clone;
+						beginningWall =clone;
 					}
-					if(bpn ==orig)
+					if(endingWall ==orig)
 					{
-						bpn =clone;
+						endingWall =clone;
 					}
 				}
 			}
@@ -328,7 +328,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 		private void ChangeRoomZWalls()
 		{
 			// Rooms bounding this wall have their floor contours adjusted to the wall's openings.
-			CaltaRa.Elements.Wall.WallSegmentList segs = GetRoomSegments();
+			CaltaRa.Collections.WallSegmentList segs = GetRoomSegments();
 			for (int i = 0; i < segs.Count; ++i)
 				if (segs[i].Reference != null)
 				{

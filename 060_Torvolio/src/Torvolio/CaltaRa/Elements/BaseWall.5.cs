@@ -525,7 +525,7 @@ namespace Torvolio.CaltaRa.Elements
     /// </summary>
     private void CollectMaterialIDs()
     {
-      bpf.Clear();
+      segmentMatIDs.Clear();
       foreach (WallSide wallSide in wallSides)
       {
         foreach (WallSegment segment in wallSide.Segments)
@@ -534,7 +534,7 @@ namespace Torvolio.CaltaRa.Elements
           // lateralMatID are left out.
           if (segment.IsInside && segment.MatID > lateralMatID)
           {
-            bpf.Add(wallSide.Location, segment.MatID);
+            segmentMatIDs.Add(wallSide.Location, segment.MatID);
           }
         }
       }
@@ -647,7 +647,7 @@ namespace Torvolio.CaltaRa.Elements
     private int CreateMaterialCopyWithNewMaterialIndex(BaseWallProperties wallProps, AECMaterial newMat)
     {
       if (newMat == null)
-        throw new CyUtil.BaseArgumentNullException("newMat");
+        throw new PrilaZo.BaseArgumentNullException("newMat");
 
       var newMat2 = new AECMaterial(newMat);
       newMat2.CloneVisuMaterial();

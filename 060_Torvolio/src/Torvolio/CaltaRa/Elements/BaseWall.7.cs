@@ -4,29 +4,19 @@ using System.ComponentModel;
 using System.Linq;
 using System.Windows.Forms;
 using Infragistics.Win.UltraWinTree;
-using Torvolio.CaltaRa.AutoPosition;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Editing.Modifier;
 using Torvolio.CaltaRa.Elements.Layer;
-using Torvolio.CaltaRa.Elements.Opening;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Elements.Zones;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Project;
 using Torvolio.CyNcStruct;
-using Torvolio.CaltaRa.Graphics;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Editing;
 using Torvolio.CyCore.Editing.AssignProperties;
-using Torvolio.CyCore.Editing.Snapping;
-using Torvolio.CyCore.Fields;
 using Torvolio.CyCore.Grids;
 using Torvolio.CyCore.Layers;
-using Torvolio.CyCore.PModels;
 using Torvolio.CyCore.Quantities;
-using Torvolio.CyCore.Scaling;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
@@ -34,29 +24,14 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
-using Torvolio.CySolid.Generation;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Windows.Forms;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Graphics.Labels;
-using Torvolio.CaltaRa.Layouts;
-using Torvolio.CaltaRa.Model.MaterialAssignment;
-using Torvolio.CaltaRa.ObjectGeneration;
-using Torvolio.CaltaRa.Project.Standards;
-using Torvolio.CaltaRa.Toolbars;
-using Torvolio.CaltaRa.Undo;
-using Torvolio.CaltaRa.Undo.UndoStructs;
-using Torvolio.CaltaRa.Utilities;
-using Torvolio.CaltaRa.Visualization;
-using Torvolio.CaltaRa.Zones;
-using Torvolio.PrilaZo.Native;
 using DocumentEventArgs = Torvolio.CyCore.DocumentEventArgs;
 using ViewMan = Torvolio.CyCore.ViewMan;
-using Torvolio.PrilaZo.Mtv;
-using Torvolio.PrilaZo.Spatial;
 
 namespace Torvolio.CaltaRa.Elements
 {
@@ -597,15 +572,15 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			if (wall == null) return;
 
-			if (this.bpm == wall)
+			if (this.beginningWall == wall)
 			{
-				this.bpm = null;
+				this.beginningWall = null;
 				wall.DisconnectFixedIntersection(this);
 			}
 
-			if (this.bpn == wall)
+			if (this.endingWall == wall)
 			{
-				this.bpn = null;
+				this.endingWall = null;
 				wall.DisconnectFixedIntersection(this);
 			}
 		}
@@ -617,24 +592,24 @@ namespace Torvolio.CaltaRa.Elements
 		public void DisconnectFixedIntersection(IntersectionLocation loc) {
 			switch (loc) {
 				case IntersectionLocation.Beginning: {
-					BaseWall wall = this.bpm;
+					BaseWall wall = this.beginningWall;
 					if (wall == null)
 						break;
 					if (this == wall.FixedIntersectedWallBeginning)
 						wall.FixedIntersectedWallBeginning = null;
 					if (this == wall.FixedIntersectedWallEnd)
 						wall.FixedIntersectedWallEnd = null;
-					this.bpm = null;
+					this.beginningWall = null;
 				}
 					break;
 				case IntersectionLocation.End: {
-					BaseWall wall = this.bpn;
+					BaseWall wall = this.endingWall;
 					if (wall != null) {
 						if (this == wall.FixedIntersectedWallBeginning)
 							wall.FixedIntersectedWallBeginning = null;
 						if (this == wall.FixedIntersectedWallEnd)
 							wall.FixedIntersectedWallEnd = null;
-						this.bpn = null;
+						this.endingWall = null;
 					}
 				}
 					break;
@@ -652,7 +627,7 @@ namespace Torvolio.CaltaRa.Elements
 			this.DisconnectFixedIntersection(loc1);
 			switch (loc1) {
 				case IntersectionLocation.Beginning:
-					this.bpm = wall;
+					this.beginningWall = wall;
 					switch (loc2) {
 						case IntersectionLocation.Beginning:
 							wall.FixedIntersectedWallBeginning = this;
@@ -663,7 +638,7 @@ namespace Torvolio.CaltaRa.Elements
 					}
 					break;
 				case IntersectionLocation.End:
-					this.bpn = wall;
+					this.endingWall = wall;
 					switch (loc2) {
 						case IntersectionLocation.Beginning:
 							wall.FixedIntersectedWallBeginning = this;
@@ -679,14 +654,14 @@ namespace Torvolio.CaltaRa.Elements
 		public bool HasFixedIntersection(BaseWall wall)
 		{
 			if (wall == null) return false;
-			if (this.bpm == wall || this.bpn == wall) {
+			if (this.beginningWall == wall || this.endingWall == wall) {
 				return true;
 			}
 			return false;
 		}
 
 		public bool HasFixedIntersection(bool beginning) {
-			return beginning ? this.bpm != null : this.bpn != null;
+			return beginning ? this.beginningWall != null : this.endingWall != null;
 		}
 
 		public bool HasFixedIntersection() {
@@ -696,9 +671,9 @@ namespace Torvolio.CaltaRa.Elements
 		public BaseWall GetConnectedWall(IntersectionLocation loc) {
 			switch (loc) {
 				case IntersectionLocation.Beginning:
-					return this.bpm;
+					return this.beginningWall;
 				case IntersectionLocation.End:
-					return this.bpn;
+					return this.endingWall;
 				default:
 					return null;
 			}
@@ -717,7 +692,7 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			bqz(ownProperties);
 			bra(ownProperties);
-			this.bpf.ReassignInnerMatIDs(this);
+			this.segmentMatIDs.ReassignInnerMatIDs(this);
 			foreach (WallSide ws in this.wallSides) {
 				foreach (WallSegment ws2 in ws.Segments) {
 					if (ws2.IsInside) {
@@ -792,13 +767,13 @@ namespace Torvolio.CaltaRa.Elements
 						// Stored inner material IDs are given out in order to inside segments
 						// only; segments beyond the count of stored IDs get none.
 						if (wallSegment.IsInside && wallSegment.IsInside && num < this.bpe.Count) {
-							this.bpf.Add(wallSide.Location, (int)this.bpe[num]);
+							this.segmentMatIDs.Add(wallSide.Location, (int)this.bpe[num]);
 							num++;
 						}
 					}
 				}
 			}
-			this.bpf.ReassignInnerMatIDs(this);
+			this.segmentMatIDs.ReassignInnerMatIDs(this);
 		}
 
 		public void CreateInnerMaterial(WallSegment wallSegment)
@@ -970,7 +945,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			base.OnApplyingData(eventArgs);
 			// Takes a snapshot of the layout before the dialog data is applied.
-			bpy = new BaseLayoutProperties(LayoutProps);
+			layoutProperties = new BaseLayoutProperties(LayoutProps);
 			if (!bro(eventArgs.DataObjects))
 			{
 				eventArgs.Cancel = true;

@@ -4,9 +4,7 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Controls;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Manager;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Properties;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
@@ -19,7 +17,6 @@ using Torvolio.CyCore.Sections;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.Text;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Collections;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -38,7 +35,6 @@ using System.Linq;
 using System.Runtime.Serialization;
 using System.Text;
 using System.Windows.Forms;
-using Instantiators = Collections.Instantiators;
 
 /// <summary>
 /// Baseclass for interior, exterior and party walls

@@ -3,43 +3,23 @@ using Infragistics.Win.UltraWinTree;
 using System.Collections;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Text;
-using Torvolio.PrilaZo.OrderedDictionaries;
-using Torvolio.CaltaRa.Enums;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.Selection;
-using Torvolio.CyCore.Structures;
-using Torvolio.CyCore.Geo;
-using Torvolio.CyCore.Geo.Polys;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyCore.Connectors;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Windows;
-using Torvolio.CyGUI.Input;
-using Torvolio.CyGUI.Windows.Rulers;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyVisu.Visu3D;
 using Torvolio.CySolid;
-using Torvolio.CySolid.Material;
 using Torvolio.CyCatalog;
-using Torvolio.CyCatalog.CatalogManagement;
 using Torvolio.CaltaRa.Elements.Layer;
-using Torvolio.CaltaRa.Elements.Materials;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Info;
-using Torvolio.CyCore.Partners;
-using Torvolio.CaltaRa.Connectors;
-using Torvolio.CyCore.Parts;
-using Torvolio.CaltaRa.Catalog;
 
 
 using Torvolio.CyCore.Editing.AssignProperties;
 using Torvolio.CyCore.Quantities;
-using Torvolio.CyGUI.Constraints;
 
 namespace Torvolio.CaltaRa.Elements
 {

@@ -10,19 +10,11 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Registry;
-using Torvolio.PrilaZo.Helper;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Resource;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.IO;
-using Torvolio.CyGUI.PageDialog;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.IO.DXFIOCore;
-using Torvolio.CyGUI.IO.VG;
-using Torvolio.CaltaRa.Framework;
 using Torvolio.CySolid;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements.Wall;
@@ -30,7 +22,6 @@ using Torvolio.CyNcStruct;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Text;
-using Torvolio.CaltaRa.UC.UCBaseWindowConstruction;
 
 namespace Torvolio.CaltaRa.Elements
 {

@@ -4,45 +4,28 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.Serialization;
 
-using Torvolio.CaltaRa.Elements.RoomSketch;
-using Torvolio.CaltaRa.Elements.RoomSketch.Rect;
-using Torvolio.CaltaRa.Repository;
-using Torvolio.CaltaRa.Repository.Wall;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Wall.FacadeGrid;
-using Torvolio.CaltaRa.Prices;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Dimensioning;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.Material;
 using Torvolio.CyCore.Editing;
 using Torvolio.CyCore.Editing.AssignProperties;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Math;
 using Torvolio.CyCore.Properties;
 using Torvolio.CyCore.Quantities;
-using Torvolio.CyCore.Queries;
-using Torvolio.CyCore.Queries.ObjectQueryProgram;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.Visu;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.UserInterface;
 using Torvolio.CyGUI.Windows;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.StaticMathLib;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.CyVisu.Geo3D;
 using Torvolio.CyVisu.Public;
-using UserInterfaceStrings = Torvolio.CaltaRa.Resources.UserInterfaceStrings;
 using Bool = Torvolio.CyMath.Bool;
-using Torvolio.CaltaRa.Exceptions;
-using Torvolio.CaltaRa.Util;
 
 namespace Torvolio.CaltaRa.Elements
 {

@@ -2,15 +2,13 @@ using System;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Undo;
-using Torvolio.CyCore.Document;
+using static Torvolio.CyCore.Document;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.References;
-using Torvolio.CaltaRa.Undo;
 
 namespace Torvolio.CaltaRa.Elements
 {
@@ -51,40 +49,10 @@ namespace Torvolio.CaltaRa.Elements
 
     /// <summary>
     /// Contract for an element in the AEC parent and child tree; it is also cloneable and
-    /// comparable.
+    /// comparable. The members stand in IAECElement.cs.
     /// </summary>
-    public interface IAECElement : IBaseObject, ICloneable, IComparable
+    public partial interface IAECElement : IBaseObject, ICloneable, IComparable
     {
-        #region Properties public
-
-        /// <summary>
-        /// Parent in the tree; the top element of a tree may have no parent.
-        /// </summary>
-        IAECElement Parent { get; set; }
-        AECElementList Children { get; }
-        /// <summary>
-        /// Height level of the element.
-        /// </summary>
-        double Level { get; set; }
-        /// <summary>
-        /// True when the element takes part in tree handling as a tree element.
-        /// </summary>
-        bool IsTreeElement { get; }
-        #endregion
-
-
-        #region Methods public
-        /// <summary>
-        /// Adds a child element; undoRedo chooses whether the change is recorded for undo. Returns
-        /// an int, in the style of the list Add methods.
-        /// </summary>
-        int AddChildElement(IAECElement childElement, bool undoRedo);
-        /// <summary>
-        /// Removes a single child; undoRedo chooses whether the change is recorded for undo.
-        /// </summary>
-        void RemoveChildElement(IAECElement childElement, bool undoRedo);
-        void RemoveChildren();
-        #endregion
     }
 
     /// <summary>
@@ -95,7 +63,7 @@ namespace Torvolio.CaltaRa.Elements
         /// <summary>
         /// The optional x, y and numberOfModulesToRemove all default to 0.
         /// </summary>
-        void BuildRoofPlant(CyCore.Document.Document activeDocument, Elements.Roof.RoofCrease roofCrease, int x = 0, int y = 0, int numberOfModulesToRemove = 0);
+        void BuildRoofPlant(CyCore.Document activeDocument, Elements.Roof.RoofCrease roofCrease, int x = 0, int y = 0, int numberOfModulesToRemove = 0);
         /// <summary>
         /// Flat roof plants are placed on a polygon, using a position and two direction vectors for
         /// the panel axes.

@@ -1,12 +1,9 @@
 using Torvolio.CyCore;
 using Torvolio.CyCore.Serialization;
-using Torvolio.CyGUI.Base.Visu.Viewer;
 using Torvolio.CyMath;
 using Torvolio.CySolid.Collections;
-using Torvolio.CaltaRa.Attributes;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Properties;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Materials;
@@ -17,7 +14,7 @@ namespace Torvolio.CaltaRa.Elements
 	/// <summary>
 	/// Summary description for IAECElement.
 	/// </summary>
-	public interface IAECElement : ILinkableFoilObject, IClippable
+	public partial interface IAECElement : ILinkableFoilObject, IClippable
 	{
 		/// <summary>
 		/// Gets or sets the building element to which the current element belongs.

@@ -9,7 +9,6 @@ using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
 using System.Runtime.Serialization;
 using NineRays.Obfuscator;
-using Torvolio.CyVisu.Material;
 
 namespace Torvolio.CaltaRa.Materials
 {

@@ -67,7 +67,7 @@ namespace Torvolio.CaltaRa.Materials
             {
                 // A culture-specific file next to the application wins over the per-user config of
                 // the same name.
-                string path = Path.Combine(CyUtil.GlobalConfig.AppCulturePath, ResourceHelper.GetString("strMaterialDefaultsFileName") + CyConfig.DefaultConfigExtension);
+                string path = Path.Combine(PrilaZo.GlobalConfig.AppCulturePath, ResourceHelper.GetString("strMaterialDefaultsFileName") + CyConfig.DefaultConfigExtension);
                 if (File.Exists(path))
                 {
                     defaultsConfig = new CyConfig(path);
@@ -78,7 +78,7 @@ namespace Torvolio.CaltaRa.Materials
                 }
             }
             catch (Exception exc)
-            { CyUtil.Logging.Log(this, "ReadDefaults", exc, CyUtil.LoggingType.Error); }
+            { PrilaZo.Logging.Log(this, "ReadDefaults", exc, PrilaZo.LoggingType.Error); }
             // An unreadable or empty config returns before Clear, so earlier defaults survive a
             // failed reload.
             if (defaultsConfig == null || defaultsConfig.Categories.Count < 1)
@@ -120,7 +120,7 @@ namespace Torvolio.CaltaRa.Materials
             CyConfig databaseConfig = null;
             try
             {
-                string path = Path.Combine(CyUtil.GlobalConfig.AppCulturePath, ResourceHelper.GetString("strMaterialDatabaseFileName") + CyConfig.DefaultConfigExtension);
+                string path = Path.Combine(PrilaZo.GlobalConfig.AppCulturePath, ResourceHelper.GetString("strMaterialDatabaseFileName") + CyConfig.DefaultConfigExtension);
                 if (File.Exists(path))
                 {
                     databaseConfig = new CyConfig(path);
@@ -132,7 +132,7 @@ namespace Torvolio.CaltaRa.Materials
             }
             catch (Exception exc)
             {
-                CyUtil.Logging.Log(this, "ReadDatabase", exc, CyUtil.LoggingType.Error);
+                PrilaZo.Logging.Log(this, "ReadDatabase", exc, PrilaZo.LoggingType.Error);
             }
             // As with the defaults, a failed or empty load leaves the current tree untouched
             // instead of clearing it.
@@ -156,7 +156,7 @@ namespace Torvolio.CaltaRa.Materials
             try
             {
                 // test if config is in culture path
-                string path = Path.Combine(CyUtil.GlobalConfig.AppCulturePath, ResourceHelper.GetString("strMaterialDatabaseFileName") + CyConfig.DefaultConfigExtension);
+                string path = Path.Combine(PrilaZo.GlobalConfig.AppCulturePath, ResourceHelper.GetString("strMaterialDatabaseFileName") + CyConfig.DefaultConfigExtension);
                 if (File.Exists(path))
                 {
                     databaseConfig = new CyConfig(path);
@@ -168,7 +168,7 @@ namespace Torvolio.CaltaRa.Materials
             }
             catch (Exception exc)
             {
-                CyUtil.Logging.Log(this, "WriteDatabase", exc, CyUtil.LoggingType.Error);
+                PrilaZo.Logging.Log(this, "WriteDatabase", exc, PrilaZo.LoggingType.Error);
             }
             // The write goes to the same file that ReadDatabase prefers, the culture-path copy
             // when it exists. A null config skips the write entirely and only the logged exception

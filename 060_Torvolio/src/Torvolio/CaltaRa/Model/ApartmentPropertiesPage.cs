@@ -3,7 +3,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Infragistics.Win;
-using Infragistics.Win.AppStyling;
 using Infragistics.Win.Misc;
 using Infragistics.Win.UltraWinEditors;
 using Infragistics.Win.UltraWinTree;

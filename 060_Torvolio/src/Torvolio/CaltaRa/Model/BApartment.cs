@@ -1,6 +1,5 @@
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Requests;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using System;

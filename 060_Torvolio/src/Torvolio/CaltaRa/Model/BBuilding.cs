@@ -259,7 +259,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 Logging.Log(this, "OnReconstructReferences",
                     "No stories in this building!",
-                    LoggingType.DEBUG);
+                    LoggingType.Debug);
             }
             else if (_currentStoryGuid == Guid.Empty)
             {
@@ -1179,7 +1179,7 @@ namespace Torvolio.CaltaRa.Model
                                 // Set dependencies of wall segments in the new story to
                                 // each other so that we can move dependant wall segments later.
                                 if(newSegments.Count > 0)
-                                    Wall.WallIntersector.SetNextSegments(newSegments[0].WallSide.Owner, newFoil, newStory);
+                                    Elements.Wall.WallIntersector.SetNextSegments(newSegments[0].WallSide.Owner, newFoil, newStory);
                             }
                             catch (Exception ex)
                             {
@@ -1336,7 +1336,7 @@ namespace Torvolio.CaltaRa.Model
             }
             catch (Exception ex)
             {
-                Logging.Log(this, "AddStory", ex.Message, LoggingType.ERROR);
+                Logging.Log(this, "AddStory", ex.Message, LoggingType.Error);
                 // Try to fix an broken _building...
                 BaseObjectCollList deleteList = new BaseObjectCollList();
                 foreach (IBaseObject baseObj in newStory.Foils.BaseObjectList)
@@ -1572,7 +1572,7 @@ namespace Torvolio.CaltaRa.Model
         /// <param name="source">Source segment</param>
         /// <param name="walls">List of walls with wall sides</param>
         /// <returns>_Current ordered _wall segment or _wall without physical extend</returns>
-        private Wall.WallSegment FindNextSegment(Wall.WallSegment source, BaseWallList walls)
+        private Elements.Wall.WallSegment FindNextSegment(Elements.Wall.WallSegment source, BaseWallList walls)
         {
             // Compare start and end point of all segments
             WallSegmentList nextSegments = new WallSegmentList();
@@ -1583,7 +1583,7 @@ namespace Torvolio.CaltaRa.Model
                 {
                     for (int i = 0; i < wall.WallSides[j].Segments.Count; i++)
                     {
-                        Wall.WallSegment ws = wall.WallSides[j].Segments[i];
+                        Elements.Wall.WallSegment ws = wall.WallSides[j].Segments[i];
                         if (ws.p1.NearEqual(source.p2))
                         {
                             nextSegments.Add(ws);
@@ -1598,7 +1598,7 @@ namespace Torvolio.CaltaRa.Model
                 return nextSegments[0];
             }
 
-            foreach (Wall.WallSegment segment in nextSegments)
+            foreach (Elements.Wall.WallSegment segment in nextSegments)
             {
                 if (segment.WallSide.Owner != source.WallSide.Owner)
                 {

@@ -32,7 +32,6 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Elements.Room;
 using Torvolio.CaltaRa.Elements.Stair;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements.InternalCladding;
@@ -2468,7 +2467,7 @@ namespace Torvolio.CaltaRa.Model
 						Solid replacementSolid;
 						try
 						{
-							BaseStairProperties baseProps = stair.ftz;
+							BaseStairProperties baseProps = stair.Props;
 							if (baseProps != null)
 							{
 								// include steel construction for landings and stairwells
@@ -2512,7 +2511,7 @@ namespace Torvolio.CaltaRa.Model
 									// For WoFlV a stair is subtracted only when it has more than 3
 									// steps. A stair with exactly MinStairSteps steps stays in the
 									// area.
-									if ((stair.ftz.StairSteps > MinStairSteps) && bounds.IntersectsBounds (sBounds))
+									if ((stair.Props.StairSteps > MinStairSteps) && bounds.IntersectsBounds (sBounds))
 									{
 										solid.Difference (replacementSolid);
 									}

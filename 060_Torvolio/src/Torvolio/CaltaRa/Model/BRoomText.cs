@@ -3,18 +3,12 @@ using System.Runtime;
 using System.Runtime.Serialization;
 using System.Text;
 using System.Xml.Serialization;
-using Torvolio.CyVisu.Primitive;
 using Torvolio.CyCore;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Interop;
-using Torvolio.PrilaZo.ClassExtensions;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
-using Torvolio.CyCore.Conversion;
-using Torvolio.CyCore.Param;
 using Torvolio.CyCore.Text;
 using Torvolio.CyVisu;
-using Torvolio.CyCore.Buildup;
 using Torvolio.CyVisu.Base;
 using Torvolio.CySolid;
 
@@ -66,11 +60,11 @@ namespace Torvolio.CaltaRa.Model
 		public override void OnReconstructReferences()
 		{
 			base.OnReconstructReferences();
-			// With no parent after loading, the text is handed to AECManager.eq; with a BRoom
+			// With no parent after loading, the text is handed to AECManager.DeferredTextUpdates; with a BRoom
 			// parent, the room is told about it again through wp.
 			if (this.Parent == null)
 			{
-				AECManager.eq.Add(this);
+				AECManager.DeferredTextUpdates.Add(this);
 			}
 			else
 			{

@@ -357,14 +357,14 @@ namespace Torvolio.CaltaRa.Model
 		/// wall with a segment not inside, and records the walls it passes; null when the storey
 		/// has no rooms or no closed outline of at least three points forms.
 		/// </summary>
-		internal u.f yb()
+		internal MultiMeasurement.BMeasureMulti GetBuildingContour()
 		{
 			if (this.rooms.Count == 0)
 			{
 				return null;
 			}
 
-			u.f outline = new u.f();
+			MultiMeasurement.BMeasureMulti outline = new MultiMeasurement.BMeasureMulti();
 			outline.Contour = new Poly2();
 
 			BaseObjectCollList walls = new BaseObjectCollList();

@@ -1192,17 +1192,17 @@ namespace Torvolio.CaltaRa.Model
                 }
                 else
                 {
-                    roomText = new BRoomText(Document, bRoom, Application.ActiveView, BRoom.we);
+                    roomText = new BRoomText(Document, bRoom, Application.ActiveView, BRoom.DefaultTextProperties);
                 }
 
                 deletedRoomTexts.RemoveAt(0);
             }
             else
             {
-                roomText = new BRoomText(Document, bRoom, Application.ActiveView, BRoom.we);
+                roomText = new BRoomText(Document, bRoom, Application.ActiveView, BRoom.DefaultTextProperties);
             }
 
-            bRoom.wf(this.currentFoil, false, segmentList);
+            bRoom.CreateFloor(this.currentFoil, false, segmentList);
             Document.Insert(bRoom.Floor, this.currentFoil, Document.UndoMode.IgnoreUndo);
 
             AddRoom(bRoom, this.CurrentFoil, Document.UndoMode.IgnoreUndo);
@@ -1257,7 +1257,7 @@ namespace Torvolio.CaltaRa.Model
 
             if (room != null)
             {
-                room.wl(segmentList);
+                room.AssignWallSegments(segmentList);
 
                 UpdateWallLayouts(room, segmentList);
 
@@ -2004,12 +2004,12 @@ namespace Torvolio.CaltaRa.Model
                     if (newRooms[i].Floor != null && foundRoom.Floor != null)
                     {
                         newRooms[i].Document.ViewManRemove(newRooms[i].Floor, false);
-                        newRooms[i].Floor.bur(foundRoom.Floor);
+                        newRooms[i].Floor.AdoptPropertiesFrom(foundRoom.Floor);
 
                         if (newRooms[i].Cladding != null && foundRoom.Cladding != null)
                         {
                             newRooms[i].Document.ViewManRemove(newRooms[i].Cladding, false);
-                            newRooms[i].Cladding.bvg(foundRoom.Cladding);
+                            newRooms[i].Cladding.CopyCladdingFrom(foundRoom.Cladding);
                             newRooms[i].Cladding.ConstructSolidGeometry();
                             newRooms[i].Document.ViewManInsert(newRooms[i].Cladding, false);
                         }
@@ -2017,7 +2017,7 @@ namespace Torvolio.CaltaRa.Model
                         newRooms[i].Document.ViewManInsert(newRooms[i].Floor, false);
                     }
 
-                    newRooms[i].wk(foundRoom);
+                    newRooms[i].TakeOverFrom(foundRoom);
                     this.deletedRooms.RemoveAt(index);
                 }
 

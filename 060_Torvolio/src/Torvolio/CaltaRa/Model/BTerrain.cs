@@ -7,29 +7,21 @@ using Torvolio.PrilaZo;
 using Torvolio.CySolid;
 using Torvolio.CyVisu;
 using Torvolio.CyGUI;
-using Torvolio.CyGUI.Views;
 using Torvolio.CyCatalog;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Services;
 using Torvolio.CyCore.Views;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Fields;
 using Torvolio.CyCore.Layers;
-using Torvolio.CyCore.Position;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.Serialization;
 
 namespace Torvolio.CaltaRa.Model
 {
     using Torvolio.CaltaRa.Elements;
-    using Torvolio.CaltaRa.Elements.Room;
     using Torvolio.CaltaRa.Elements.Stair;
     using Torvolio.CaltaRa.Elements.Wall;
-    using Torvolio.CaltaRa.Elements.Window;
     using Torvolio.CaltaRa.Elements.Terrain;
-    using Torvolio.CaltaRa.ViewMan;
-    using Torvolio.CaltaRa.Manipulators.Build;
     using Torvolio.CaltaRa.Collections;
 
 	/// <summary>

@@ -7,13 +7,10 @@ using System.Runtime.Serialization;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Exceptions;
 using Torvolio.PrilaZo.Configuration;
 
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialog;
-using Torvolio.CyGUI.Engine;
 
 using Torvolio.CyCore;
 

@@ -2,16 +2,12 @@ using System.Xml.Xsl;
 
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
-using Torvolio.CyMath.Elements; 
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialog;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Scripting;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Stair;
-using Torvolio.CaltaRa.Elements.Room;
 using Torvolio.CaltaRa.Model;
 
 namespace Torvolio.CaltaRa.Model

@@ -6,14 +6,10 @@ using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialog;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Scripting;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Stair;
-using Torvolio.CaltaRa.Elements.Room;
-using Torvolio.CaltaRa.Elements.Window;
 using Torvolio.CaltaRa.Model;
 
 namespace Torvolio.CaltaRa.Model

@@ -1,15 +1,10 @@
 using System;
-using Torvolio.CyBase;
-using Torvolio.CyBase.GUID;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Visual;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.LanguageHandling;
-using Torvolio.PrilaZo.Log;
 
 namespace Torvolio.CaltaRa.Model
 {

@@ -1,19 +1,13 @@
 using System;
-using Torvolio.CaltaRa.Base;
-using Torvolio.CyBase;
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Visual;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using CySolid = Torvolio.CySolid;
-using Torvolio.CySolid.Operation;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Compare;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.CyBase.GUID;
 
 namespace Torvolio.CaltaRa.Model
 {

@@ -6,13 +6,9 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CySolid;
 
-using Torvolio.CyBase.GUID;
 using Torvolio.CyCatalog;
-using Torvolio.CyCore.Name;
-using Torvolio.CyCore.Visual;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Compare;
 using Torvolio.PrilaZo.Configuration;
 
 namespace Torvolio.CaltaRa.Model

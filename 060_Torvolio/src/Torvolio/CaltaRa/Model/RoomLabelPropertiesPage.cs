@@ -11,7 +11,6 @@ using Torvolio.CyCore;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Controls.ComboListView;
 using Torvolio.CyGUI.Controls.ControlListView;
 
 namespace Torvolio.CaltaRa.Model

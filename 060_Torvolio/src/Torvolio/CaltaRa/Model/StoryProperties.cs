@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Factories;
 using Torvolio.CyCore.Interfaces;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;

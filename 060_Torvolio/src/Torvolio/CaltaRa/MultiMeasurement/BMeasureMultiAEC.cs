@@ -55,8 +55,8 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 			List<Vector2> points = new List<Vector2>();
 
-			points.Add(info.ftd.p1);
-			points.Add(info.ftd.p2);
+			points.Add(info.RefLine.p1);
+			points.Add(info.RefLine.p2);
 
 			Vector3List p2ds = new Vector3List();
 
@@ -71,17 +71,17 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 			Line3List lof = new Line3List();
 
-			foreach(WallSystemMeasureExtractor.MeasureLineCouple measureCouple in info.MeasureLines)
+			foreach(WallMeasureInfo measureCouple in info.MeasureLines)
 			{
 				lof.Add(new Line3(measureCouple.MeasureLine));
 			}
 
-			p2ds = info.bgf(CyCore.Measurement.MultiMeasureDisplayOptions.X, out Vector3List arrowbasePts);
+			p2ds = info.GetPoints(CyCore.Measurement.MultiMeasureDisplayOptions.X, out Vector3List arrowbasePts);
 			// More than two points means at least one intermediate point, so there is something to
 			// dimension.
 			if (p2ds.Count > 2)
 			{
-				CyCore.Measurement.BMeasure xmeasure = new CyCore.Measurement.BMeasure(doc, Application.ActiveView, new Vector3(info.ftd.p1), new Vector3(info.ftd.p2),lof, kva, isLeft,
+				CyCore.Measurement.BMeasure xmeasure = new CyCore.Measurement.BMeasure(doc, Application.ActiveView, new Vector3(info.RefLine.p1), new Vector3(info.RefLine.p2),lof, kva, isLeft,
 				CyCore.Measurement.MeasureType.XCoord, textProps, this, CyCore.Measurement.MultiMeasureDisplayOptions.X);
 				measures.Add(xmeasure);
 				xmeasure.ParentMeasure = this;
@@ -89,7 +89,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 			}
 
-			p2ds = info.bgf(CyCore.Measurement.MultiMeasureDisplayOptions.Y, out arrowbasePts);
+			p2ds = info.GetPoints(CyCore.Measurement.MultiMeasureDisplayOptions.Y, out arrowbasePts);
 			if (p2ds.Count > 2)
 			{
 				CyCore.Measurement.BMeasure ymeasure = new CyCore.Measurement.BMeasure(doc, Application.ActiveView,
@@ -99,12 +99,12 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				kva +=multiprops.DistanceBetween;
 			}
 
-			p2ds = info.bgf(CyCore.Measurement.MultiMeasureDisplayOptions.Total, out arrowbasePts);
+			p2ds = info.GetPoints(CyCore.Measurement.MultiMeasureDisplayOptions.Total, out arrowbasePts);
 			// Two points still give a total measure when the Total display flag is off.
 			if (p2ds.Count > 2|| (p2ds.Count == 2 && !multiprops.DisplayOptions.HasFlag(CyCore.Measurement.MultiMeasureDisplayOptions.Total)))
 			{
 				// Near-vertical walls, with slope over 1000, get text rotated by pi/2.
-				textProps.TextProps.Angle = info.ftd.Slope > 1000 ? 90/180.0 * Math.PI : 0; 
+				textProps.TextProps.Angle = info.RefLine.Slope > 1000 ? 90/180.0 * Math.PI : 0; 
 				CyCore.Measurement.BMeasure totalmeasure = new CyCore.Measurement.BMeasure(doc, Application.ActiveView,
 					false, p2ds, kva, isLeft, CyCore.Measurement.MeasureType.YCoord, textProps, this, CyCore.Measurement.MultiMeasureDisplayOptions.Total, arrowbasePts);
 				measures.Add(totalmeasure);
@@ -112,7 +112,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				kva +=multiprops.DistanceBetween;
 			}
 
-			p2ds = info.bgf(CyCore.Measurement.MultiMeasureDisplayOptions.Wall, out arrowbasePts);
+			p2ds = info.GetPoints(CyCore.Measurement.MultiMeasureDisplayOptions.Wall, out arrowbasePts);
 
 			// The thickness measure is always added, so measures never ends up empty.
 			CyCore.Measurement.BMeasure thicknessMeasure = new CyCore.Measurement.BMeasure(doc, Application.ActiveView, 

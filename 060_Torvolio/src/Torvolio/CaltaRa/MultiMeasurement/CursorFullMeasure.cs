@@ -59,7 +59,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
             var vmap2D = viewMap as ViewMap2D;
             if (vmap2D == null)
                 return;
-            var fullMeasure = (FullMeasureTool)Tool;
+            var fullMeasure = (MultiFullMeasureTool)Tool;
             Line2 segment = new Line2(fullMeasure.CurrentSegment.WallSide.FirstSegment.p1, fullMeasure.CurrentSegment.WallSide.LastSegment.p2);
             // The offset is the perpendicular distance from the cursor to the wall side.
             // Offsetting by it puts the parallel line through the cursor on one of the two sides.
@@ -106,7 +106,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
                 return;
             base.Draw(graphics, viewMap, point);
             viewMap.WCtoDC(point);
-            var fullMeasure = Tool as FullMeasureTool;
+            var fullMeasure = Tool as MultiFullMeasureTool;
             if (fullMeasure != null)
             {
                 if (fullMeasure.CurrentSegment == null || viewMap.ViewMan != fullMeasure.StartViewMap.ViewMan)

@@ -17,7 +17,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 	/// Collects wall and opening intersection points along one measure line, for the outer
 	/// reference line and for the wall's inner side.
 	/// </summary>
-	class MultiLollipopLine
+	class WallMeasureInfo
 	{
 		readonly bool _isVirtualReferenceLine;
 
@@ -41,7 +41,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 		Line2 origInnerLine { get; }
 
-		internal MultiLollipopLine(Line2 line, BaseWall wall, ViewMan2D viewMan, BFoil foil, Line2 referenceLine)
+		internal WallMeasureInfo(Line2 line, BaseWall wall, ViewMan2D viewMan, BFoil foil, Line2 referenceLine)
 		{
 			// A reference line that differs from line marks a virtual reference, and openings are
 			// then skipped when points are collected.

@@ -14,7 +14,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 		readonly Line2 _refLine;
 		readonly bool _isMeasureRefLine;
 
-		internal List<MultiLollipopLine> MeasureLines { get; }
+		internal List<WallMeasureInfo> MeasureLines { get; }
 
 		internal Line2 RefLine => _refLine;
 
@@ -22,7 +22,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 		{
 			_refLine = refLine;
 			_isMeasureRefLine = isMeasureRefLine;
-			MeasureLines = new List<MultiLollipopLine>();
+			MeasureLines = new List<WallMeasureInfo>();
 		}
 
 		/// <summary>
@@ -56,7 +56,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 			if (measurementMode == MultiMeasureDisplayOptions.Doors)
 			{
-				foreach (MultiLollipopLine cLosestLine in MeasureLines)
+				foreach (WallMeasureInfo cLosestLine in MeasureLines)
 				{
 					foreach (Vector3 openingPoint in cLosestLine.InnerWallMeasurePoints)
 					{
@@ -93,7 +93,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 			else
 				if (measurementMode == MultiMeasureDisplayOptions.Openings)
 			{
-				foreach (MultiLollipopLine cLosestLine in MeasureLines)
+				foreach (WallMeasureInfo cLosestLine in MeasureLines)
 				{
 					foreach (Vector3 openingPoint in cLosestLine.OpeningMeasurePoints)
 					{
@@ -135,7 +135,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 			else
 			if (measurementMode == MultiMeasureDisplayOptions.OuterWalls)
 			{
-				foreach (MultiLollipopLine cLosestLine in MeasureLines)
+				foreach (WallMeasureInfo cLosestLine in MeasureLines)
 				{
 					foreach (Vector3 wallPoint in cLosestLine.WallMeasurePoints)
 					{
@@ -177,7 +177,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				// pointList keeps just the two ends.
 				if (_refLine.Slope > 1000) // vertical line
 				{
-					foreach (MultiLollipopLine cLosestLine in MeasureLines)
+					foreach (WallMeasureInfo cLosestLine in MeasureLines)
 					{
 						if (Util.NearEqual(cLosestLine.MeasureLine.p1.y, _refLine.p1.y) ||
 							Util.NearEqual(cLosestLine.MeasureLine.p1.y, _refLine.p2.y))
@@ -194,7 +194,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				}
 				else
 				{
-					foreach (MultiLollipopLine cLosestLine in MeasureLines)
+					foreach (WallMeasureInfo cLosestLine in MeasureLines)
 					{
 						if (Util.NearEqual(cLosestLine.MeasureLine.p1.x, _refLine.p1.x) ||
 							Util.NearEqual(cLosestLine.MeasureLine.p1.x, _refLine.p2.x))

@@ -1,4 +1,4 @@
-using Brivelin.WelneRel.Controls;
+using Torvolio.CyGUI.Controls;
 
 namespace Brivelin.CaltaRa.Elements.Wiring
 {

@@ -3,7 +3,6 @@ using Torvolio.CyCore.V2D;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Layer;
 using System.ComponentModel;
-using Torvolio.CyCore.Utils;
 using Torvolio.PrilaZo;
 
 namespace Torvolio.CaltaRa.Controls.Layer

@@ -10,9 +10,7 @@ using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
-using Torvolio.CaltaRa.Controls.OpeningConstruction.A;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CyGUI.UI;
 
 namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 {

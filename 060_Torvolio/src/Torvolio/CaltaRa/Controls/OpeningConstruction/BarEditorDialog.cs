@@ -13,14 +13,12 @@ using Torvolio.CyCore.V3D;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.BRep;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyCatalog;
-using Torvolio.CyCatalog.CatalogDataTableAdapters;
 using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
 namespace Torvolio.CaltaRa.Controls.OpeningConstruction

@@ -9,24 +9,17 @@ using Torvolio.PrilaZo.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.Primitiv;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Visualization;
-using Torvolio.CyCore.FixedFoil;
 using Torvolio.CyCore.Controls;
-using Torvolio.CyCore.Exchange;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Explode;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Controls;
 
-using Torvolio.CyPlugIn.Collections;
-using Torvolio.CyVisu.Fog;
 using Torvolio.Preview;
 
 using Torvolio.CaltaRa.Materials;

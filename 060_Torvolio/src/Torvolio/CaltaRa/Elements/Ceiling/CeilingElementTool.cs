@@ -6,14 +6,12 @@ using Infragistics.Win.UltraWinEditors;
 using Infragistics.Win.UltraWinTree;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Runtime;
 using Torvolio.PrilaZo.Windows.Forms;
 
 using Torvolio.CyMath;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.Primitiv;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CyCore;
@@ -22,14 +20,11 @@ using Torvolio.CyCore.Controls;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 
-using Torvolio.CyPlugIn.Attributes;
-using Torvolio.CyPlugIn.Collections;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Controls;
 
-using Torvolio.CaltaRa.CyGUI.Controls;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements.Layer;
 

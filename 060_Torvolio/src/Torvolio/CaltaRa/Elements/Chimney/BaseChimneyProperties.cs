@@ -7,10 +7,10 @@ namespace Torvolio.CaltaRa.Elements.Chimney
 
 	using System.Windows.Forms;
 
-	using CyUtil;
-	using CyUtil.Attributes;
-	using CyUtil.Configuration;
-	using CyUtil.IO;
+	using PrilaZo;
+	using PrilaZo.Attributes;
+	using PrilaZo.Configuration;
+	using PrilaZo.IO;
 
 	using CyMath;
 	using CyMath.Collections;
@@ -22,19 +22,14 @@ namespace Torvolio.CaltaRa.Elements.Chimney
 
 	using CyGUI.Base;
 	using CyGUI.Controls;
-	using CyGUI.Controls.ModalDialogPages;
-	using CyGUI.Controls.VersionControls;
 	using CyGUI.Drawing;
 
-	using CyAEC;
-	using CyAEC.Base;
-	using CyAEC.Collections;
-	using CyAEC.Converters;
-	using CyAEC.Materials;
-	using CyAEC.TypeEditors;
-	using CyAEC.UserControls;
+	using CaltaRa;
+	using CaltaRa.Collections;
+	using CaltaRa.Materials;
 
 	using Preview;
+	using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
 
 	/// <summary>

@@ -9,29 +9,19 @@ using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Controls.EventArgs;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Collections;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyVisu.Geometry;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.UserControls;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinEditors;
 using Torvolio.CyCore;
-using Torvolio.CyVisu.Editing.Interaction;
-using Torvolio.PrilaZo.Tagging;
 using System.Runtime.Serialization;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Torvolio.CyMath;
-using Torvolio.CyCore.PropertyManager;
-using Torvolio.CyGUI.Functions.Transform3DList;
-using Torvolio.CyGUI.Functions.Option;
-using Torvolio.CyGUI.Functions.CheckBoxList;
-using Torvolio.CyGUI.Functions.ComboBox;
-using Torvolio.CyCore.Core;
 
 namespace Torvolio.CaltaRa.Elements.Fence
 {

@@ -9,7 +9,6 @@ using Torvolio.PrilaZo.Collections;
 using Torvolio.PrilaZo.Globalization;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
-using Torvolio.PrilaZo.Tagging;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Files;

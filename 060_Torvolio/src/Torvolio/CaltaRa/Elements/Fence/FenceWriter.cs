@@ -7,7 +7,6 @@ using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.UserControls;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Globalization;
 using Torvolio.CyVisu.Files;

@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Material;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CaltaRa.Elements;

@@ -1,12 +1,8 @@
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Solid;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyCore.Cloud;
 using System.Runtime.Serialization;
-using Torvolio.CyCore.MouseCapture;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.ShapeMapping;
 using Torvolio.CyCore.Commands;
 
 namespace Torvolio.CaltaRa.Elements.Grids

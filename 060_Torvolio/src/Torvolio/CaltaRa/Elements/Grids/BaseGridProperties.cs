@@ -9,7 +9,7 @@ using Torvolio.CaltaRa.Elements.Surfaces;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Document;
+using static Torvolio.CyCore.Document;
 using Torvolio.CyCore.Grids;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI.Base;
@@ -1412,7 +1412,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 			// Clears the flag set by SetUpdateState, so the parameterless overload does not reset
 			// the fields a second time.
 			this.rebuildElements = false;
-			baseGridElement.bpa();
+			baseGridElement.CreateAnchorPoints();
 		}
 
 		protected virtual void UpdateRowElement(BaseGridRowElement row)
@@ -1805,7 +1805,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 			if (baseGridElement != null)
 			{
 				baseGridElement.Rebuild(true);
-				baseGridElement.bpa();
+				baseGridElement.CreateAnchorPoints();
 			}
 		}
 

@@ -11,7 +11,6 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Support;
 using Torvolio.CaltaRa.Elements.Profile;
 
 namespace Torvolio.CaltaRa.Elements.Grids

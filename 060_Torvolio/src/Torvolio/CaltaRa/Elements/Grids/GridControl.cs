@@ -3,16 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Defaults;
-using Torvolio.CyCore.Defaults.Categories;
-using Torvolio.CyCore.LayerStates;
-using Torvolio.CyCore.Les.Details;
-using Torvolio.CyCore.Entities.Types;
-using Torvolio.CyCore.Entities.Representations;
 using Torvolio.CyCore.Entities;
-using Torvolio.CyCore.Common;
-using Torvolio.CyCore.Cache;
-using Torvolio.CyCore.Alignments;
 using Torvolio.CyCore.Grids;
 
 using Torvolio.CyVisu.Public;
@@ -26,11 +17,7 @@ using Infragistics.Win.UltraWinEditors;
 
 using Torvolio.PrilaZo;
 
-using Torvolio.CaltaRa.AreaRequests;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Request;
-using Torvolio.CaltaRa.Support;
-using Torvolio.PrilaZo.Logger;
 
 namespace Torvolio.CaltaRa.Elements.Grids
 {

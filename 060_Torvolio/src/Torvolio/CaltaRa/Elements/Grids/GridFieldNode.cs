@@ -1,22 +1,10 @@
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Convert;
 
-using Torvolio.CyCore.States;
-using Torvolio.CyCore.Defaults;
-using Torvolio.CyCore.Common;
 using Torvolio.CyCore.Entities;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.QueryRef;
-using Torvolio.CyCore.Proj;
-using Torvolio.CyCore.Entities.Primitives;
-using Torvolio.CyCore.Alignments;
-using Torvolio.CyCore.Area;
 
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.TransientEntities;
-using Torvolio.CyVisu.TransientEntities.Items;
-using Torvolio.CyVisu.TransientEntities.Types;
 
 using Torvolio.CaltaRa.Materials;
 

@@ -6,7 +6,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V2D.Passes;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Commands;
@@ -104,11 +103,11 @@ namespace Torvolio.CaltaRa.Elements.Layer
 			}
 			else if (baseObjectType == typeof(BaseStripFoundation))
 			{
-				layers.Add(new BaseLayer(loadBearing: false, CyAEC.Resources.Strings.strFerroConcrete, 0.45, LineProperties.Default));
+				layers.Add(new BaseLayer(loadBearing: false, CaltaRa.Resources.Strings.strFerroConcrete, 0.45, LineProperties.Default));
 			}
 			else if (baseObjectType == typeof(BaseFoundation))
 			{
-				layers.Add(new BaseLayer(loadBearing: false, CyAEC.Resources.Strings.strFerroConcrete, 0.45, LineProperties.Default));
+				layers.Add(new BaseLayer(loadBearing: false, CaltaRa.Resources.Strings.strFerroConcrete, 0.45, LineProperties.Default));
 			}
 			else if (baseObjectType == typeof(BaseInternalCladding))
 			{

@@ -173,8 +173,8 @@ namespace Torvolio.CaltaRa.Elements.Layer
                 m_postProcData.DoPostProcessing(null);
 
                 if(loadedLayoutProps != null) {
-                    foreach(CyAEC.Materials.IAECMaterial mat in loadedLayoutProps.Materials) {
-                        ((CyAEC.Materials.AECMaterial)mat).OnReconstructReferences();
+                    foreach(CaltaRa.Materials.IAECMaterial mat in loadedLayoutProps.Materials) {
+                        ((CaltaRa.Materials.AECMaterial)mat).OnReconstructReferences();
                     }
                 }
 
@@ -355,7 +355,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
                     }
 
                     foreach(var material in layoutProps.Materials) {
-                        ((CyAEC.Materials.AECMaterial)material).CollectItems(writtenMaterials, writtenTextures, stringTable);
+                        ((CaltaRa.Materials.AECMaterial)material).CollectItems(writtenMaterials, writtenTextures, stringTable);
                     }
 
                     for(int i = 0; i < writtenMaterials.Count; i++) {

@@ -4,14 +4,13 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
     using System.Runtime.Serialization;
 
     using Torvolio.PrilaZo;
-    using Torvolio.PrilaZo.Algorithm;
 
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.CyMath.Geo3D;
     using Torvolio.CyVisu;
-    using Torvolio.CyVisu.Node;
     using Torvolio.CySolid;
+    using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
 	/// <summary>
 	/// Casement with a round or pointed arch outline; the top and bottom rises are kept in sync

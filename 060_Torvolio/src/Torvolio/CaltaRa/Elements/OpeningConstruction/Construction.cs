@@ -1,6 +1,6 @@
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.Collections;
 using Torvolio.PrilaZo;

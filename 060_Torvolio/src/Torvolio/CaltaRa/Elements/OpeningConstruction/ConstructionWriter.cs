@@ -4,6 +4,7 @@ using Torvolio.CyCore.Serialization;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
+using Util = Torvolio.PrilaZo.Serialization.Util;
 
 namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 {

@@ -9,13 +9,9 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 	using Torvolio.CyMath;
 
 	using Torvolio.CyVisu;
-	using Torvolio.CyVisu.Node;
 	using Torvolio.CyVisu.Public;
-	using Torvolio.CyVisu.Scene;
 
     using Torvolio.CySolid;
-    using Torvolio.CySolid.Collisions;
-    using Torvolio.CySolid.Object;
 
     /// <summary>
     /// Frame bar spanning two raster nodes; the node objects themselves never change, only their

@@ -11,6 +11,7 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyRoof;
+using Util = Torvolio.CyMath.Util;
 
 namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 {

@@ -4,7 +4,6 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 	using System.Runtime.Serialization;
 
     using Torvolio.PrilaZo;
-    using Torvolio.PrilaZo.Algorithm;
     using Torvolio.PrilaZo.Serialization;
 
     using Torvolio.CyCore.Serialization;
@@ -14,7 +13,6 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 
     using Torvolio.CySolid;
     using Torvolio.CySolid.Collections;
-    using Torvolio.CySolid.Object;
 
 	/// <summary>
 	/// Abstract infill of a casement; derived classes set shape and build the solids.

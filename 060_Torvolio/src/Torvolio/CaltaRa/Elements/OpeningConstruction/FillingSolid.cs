@@ -4,14 +4,12 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
     using System.Runtime.Serialization;
 
     using Torvolio.PrilaZo;
-    using Torvolio.PrilaZo.Algorithm;
 
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.CyMath.Geo3D;
 
     using Torvolio.CySolid;
-    using Torvolio.CySolid.Object;
     using Torvolio.CySolid.Collections;
 
 	[Serializable]

@@ -79,11 +79,11 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 			{
 				if (enumerator.Name == "refPosFitting")
 				{
-					this.refPosFitting = (FittingBase.RefPosType)info.GetValue("refPosFitting", typeof(FittingBase.RefPosType));
+					this.refPosFitting = (RefPosType)info.GetValue("refPosFitting", typeof(RefPosType));
 				}
 				else if (enumerator.Name == "refPosCasement")
 				{
-					this.refPosCasement = (FittingBase.RefPosType)info.GetValue("refPosCasement", typeof(FittingBase.RefPosType));
+					this.refPosCasement = (RefPosType)info.GetValue("refPosCasement", typeof(RefPosType));
 				}
 				else if (enumerator.Name == "offset")
 				{

@@ -10,23 +10,9 @@ using Torvolio.CyCore.MouseCapture;
 using Torvolio.CyCore.ShapeMapping;
 using Torvolio.CyCore.Cloud;
 using Torvolio.CyVisu.Collections;
-using Torvolio.PrilaZo;
-using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Solid;
-using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.Construction;
-using Torvolio.CyCore.ShapeMapping;
-using Torvolio.CyCore.Cloud;
-using Torvolio.CyMath.EventArguments;
-using Torvolio.PrilaZo;
-using Torvolio.CyMath;
-using Torvolio.CyMath.Geo2D;
-using Torvolio.CyVisu.Solid;
 using Torvolio.CySolid;
-using Torvolio.CyCore.Construction;
 using Torvolio.CyVisu;
 
 namespace Torvolio.CaltaRa.Elements.OpeningConstruction

@@ -300,7 +300,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 			// A missing file, category, loader or a null result leaves the current construction as
 			// it is.
 			if (!string.IsNullOrEmpty(fullPath) && System.IO.File.Exists(fullPath)) {
-				CyUtil.IO.IFileTypeCategory category = CyUtil.IO.IOManager.IOCategories[AECCategoryType.WindowConstructions];
+				Torvolio.PrilaZo.IO.IFileTypeCategory category = Torvolio.PrilaZo.IO.IOManager.IOCategories[AECCategoryType.WindowConstructions];
 				if (category != null) {
 					IConstructionLoader loader = category.IORegister.FindLoaderByExtension(fullPath) as IConstructionLoader;
 					if (loader != null) {
@@ -364,7 +364,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		/// the profile's and material's properties of the panel. It can only be changed when
 		/// loaded using an IO component.
 		/// </summary>
-		[CyUtil.Attributes.AssignableProperty(typeof(ResourceHelper), "strConstruction", CyUtil.Attributes.AssignablePropertyType.ReadOnly)]
+		[Torvolio.PrilaZo.Attributes.AssignableProperty(typeof(ResourceHelper), "strConstruction", Torvolio.PrilaZo.Attributes.AssignablePropertyType.ReadOnly)]
 		public Construction Construction {
 			get {
 				return this.construction;
@@ -374,7 +374,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		/// <summary>
 		/// The filling's width. Any change here will change the filling's size.
 		/// </summary>
-		[CyUtil.Attributes.AssignableProperty(typeof(ResourceHelper), "strWidth", CyUtil.Attributes.AssignablePropertyType.Value)]
+		[Torvolio.PrilaZo.Attributes.AssignableProperty(typeof(ResourceHelper), "strWidth", Torvolio.PrilaZo.Attributes.AssignablePropertyType.Value)]
 		public double Width {
 			get {
 				return this.width;
@@ -387,7 +387,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		/// <summary>
 		/// The filling's height. Any change here will change the filling's size.
 		/// </summary>
-		[CyUtil.Attributes.AssignableProperty(typeof(ResourceHelper), "strHeight", CyUtil.Attributes.AssignablePropertyType.Value)]
+		[Torvolio.PrilaZo.Attributes.AssignableProperty(typeof(ResourceHelper), "strHeight", Torvolio.PrilaZo.Attributes.AssignablePropertyType.Value)]
 		public double Height {
 			get {
 				return this.height;
@@ -400,7 +400,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		/// <summary>
 		/// The parapet height.
 		/// </summary>
-		[CyUtil.Attributes.AssignableProperty(typeof(ResourceHelper), "strParapetHeight", CyUtil.Attributes.AssignablePropertyType.Value)]
+		[Torvolio.PrilaZo.Attributes.AssignableProperty(typeof(ResourceHelper), "strParapetHeight", Torvolio.PrilaZo.Attributes.AssignablePropertyType.Value)]
 		public double ParapetHeight {
 			get {
 				return this.parapetHeight;
@@ -430,7 +430,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		/// <summary>
 		/// Whether the hinge is on the left side.
 		/// </summary>
-		[CyUtil.Attributes.AssignableProperty(typeof(ResourceHelper), "strLeftHinge", CyUtil.Attributes.AssignablePropertyType.Value)]
+		[Torvolio.PrilaZo.Attributes.AssignableProperty(typeof(ResourceHelper), "strLeftHinge", Torvolio.PrilaZo.Attributes.AssignablePropertyType.Value)]
 		public bool LeftHinge {
 			get {
 				return this.leftHinge;
@@ -443,7 +443,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		/// <summary>
 		/// Whether the distance between element and floor is calculated automatically.
 		/// </summary>
-		[CyUtil.Attributes.AssignableProperty(typeof(ResourceHelper), "strAutoElementFloorOffset", CyUtil.Attributes.AssignablePropertyType.Value)]
+		[Torvolio.PrilaZo.Attributes.AssignableProperty(typeof(ResourceHelper), "strAutoElementFloorOffset", Torvolio.PrilaZo.Attributes.AssignablePropertyType.Value)]
 		public bool AutoElementFloorOffset {
 			get {
 				return this.autoElementFloorOffset;
@@ -456,7 +456,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		/// Distance between element and floor
 		/// </summary>
 
-		[CyUtil.Attributes.AssignableProperty(typeof(ResourceHelper), "strElementFloorOffset", CyUtil.Attributes.AssignablePropertyType.Value)]
+		[Torvolio.PrilaZo.Attributes.AssignableProperty(typeof(ResourceHelper), "strElementFloorOffset", Torvolio.PrilaZo.Attributes.AssignablePropertyType.Value)]
 		public double ElementFloorOffset {
 			get {
 				return this.elementFloorOffset;

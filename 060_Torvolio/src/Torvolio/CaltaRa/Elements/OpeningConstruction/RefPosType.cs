@@ -16,15 +16,8 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.TransactionMatrix;
 
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Data;
-using Torvolio.CaltaRa.GdiPlus;
-using Torvolio.CaltaRa.Properties;
-using Torvolio.CaltaRa.References;
-using Torvolio.CaltaRa.Undo;
-using Torvolio.CaltaRa.Util;
 using System.Runtime.CompilerServices;
 
 namespace Torvolio.CaltaRa.Elements.OpeningConstruction

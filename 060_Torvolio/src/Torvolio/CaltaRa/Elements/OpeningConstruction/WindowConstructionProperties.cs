@@ -9,10 +9,8 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyMath;
-using Torvolio.CaltaRa.Geometry.BRep;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Layers;
 using Torvolio.CyGUI.Base;
 
 namespace Torvolio.CaltaRa.Elements.OpeningConstruction

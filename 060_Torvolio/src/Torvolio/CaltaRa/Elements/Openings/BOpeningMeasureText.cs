@@ -11,7 +11,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Openings;
 using Torvolio.CaltaRa.Resources;
 
 namespace Torvolio.CaltaRa.Elements.Openings
@@ -92,7 +91,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
                     return Strings.strOpeningMeasureTextSingular;
                 case TypeNameCase.Plural:
                     return Strings.strOpeningMeasureTextPlural;
-                case TypeNameCase.Genetive:
+                case TypeNameCase.Genitive:
                     return Strings.strOpeningMeasuretextGenetive;
             }
         }

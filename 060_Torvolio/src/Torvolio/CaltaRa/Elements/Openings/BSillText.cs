@@ -10,7 +10,6 @@ using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Interfaces;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Interfaces.Roof;
 
 namespace Torvolio.CaltaRa.Elements.Openings
 {
@@ -70,11 +69,11 @@ namespace Torvolio.CaltaRa.Elements.Openings
 				// names.
 				default:
 					return base.GetTypeName(nameCase);
-				case TypeNameCase.DefaultSingular:
+				case TypeNameCase.Singular:
 					return ResourceHelper.GetString("strSillTextSingular");
-				case TypeNameCase.DefaultPlural:
+				case TypeNameCase.Plural:
 					return ResourceHelper.GetString("strSillTextPlural");
-				case TypeNameCase.DefaultGenitive:
+				case TypeNameCase.Genitive:
 					return ResourceHelper.GetString("strSillTextGenitive");
 			}
 		}

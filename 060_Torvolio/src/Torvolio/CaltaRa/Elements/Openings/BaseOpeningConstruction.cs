@@ -10,24 +10,18 @@ using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.Utility;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyGUI.WndControls;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu.Public;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Properties;
 using System.Drawing.Printing;
-using Torvolio.CyGUI.Main.Commands;
 using Torvolio.CySolid;
-using Torvolio.CyGUI.Visualization;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyCore.Entities;
 using Torvolio.CyCore.Entities.Tools;
-using Torvolio.CyGUI.WndControls.Sets;
 using Torvolio.CaltaRa.Elements.OpeningConstruction;
-using Torvolio.CyGUI.WndControls.Sets.Columns;
 using Torvolio.PrilaZo;
 
 namespace Torvolio.CaltaRa.Elements.Openings

@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.Serialization;
-using Torvolio.CaltaRa.Elements.Openings.Dialog;
 using Torvolio.CyCore;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;

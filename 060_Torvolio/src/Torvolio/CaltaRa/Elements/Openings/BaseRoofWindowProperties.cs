@@ -12,8 +12,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Interfaces;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Interfaces.Roof;
-using Torvolio.CaltaRa.Interfaces.Openings;
 
 namespace Torvolio.CaltaRa.Elements.Openings
 {

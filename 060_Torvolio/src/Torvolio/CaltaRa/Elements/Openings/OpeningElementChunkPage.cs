@@ -9,7 +9,6 @@ using Torvolio.CyCore;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Sketches;
-using Torvolio.CyGUI.Tree;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;

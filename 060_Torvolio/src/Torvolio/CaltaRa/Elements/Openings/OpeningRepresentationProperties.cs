@@ -1,6 +1,5 @@
 using System;
 using System.Linq;
-using Torvolio.CaltaRa.Util;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Measurement;

@@ -5,7 +5,7 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Geo2D; 
+using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CySolid;
 using Torvolio.CaltaRa.Materials;

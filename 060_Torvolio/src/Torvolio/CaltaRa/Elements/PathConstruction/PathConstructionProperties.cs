@@ -703,7 +703,7 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                 // bounding box sizes it. The ellipse is discretized into 32 points.
                 rect = new Ellipse2(Vector2.zeroVector, Width / 2, Height / 2).Discretize(32, true);
             }
-            else if (profileType == ProfileType.Default || face == null)
+            else if (profileType == ProfileType.Rect || face == null)
             {
                 // A closed rectangle centred on the origin, built from the stored width and height
                 // fields. Example: 0.1 × 0.1 gives corners at ±0.05.

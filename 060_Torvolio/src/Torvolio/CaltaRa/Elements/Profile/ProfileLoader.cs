@@ -6,22 +6,16 @@ using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Exceptions;
 
 using Torvolio.CyMath.Geo2D;
 
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.SceneObjects.Scene;
 using Torvolio.CyVisu.Files;
 
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Sites;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.SceneObjects;
-using Torvolio.CaltaRa.Commands;
-using Torvolio.CaltaRa.GUI;
 
 namespace Torvolio.CaltaRa.Elements.Profile
 {

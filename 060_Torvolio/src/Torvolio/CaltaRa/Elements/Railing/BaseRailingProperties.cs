@@ -526,14 +526,14 @@ namespace Torvolio.CaltaRa.Elements.Railing
             set { defaultSegment_ = value; }
             
         }
-        [AssignableProperty(typeof(ResourceHelper), "strWithFillings", table: AssignablePropertyType.Table)]
+        [AssignableProperty(typeof(ResourceHelper), "strWithFillings", AssignablePropertyType.Table)]
         public bool WithFillings
         {
             get { return withFill_; }
             set { withFill_ = value; }
         }
 
-        [AssignableProperty(typeof(ResourceHelper), "strPoleSettings", table: AssignablePropertyType.Table)]
+        [AssignableProperty(typeof(ResourceHelper), "strPoleSettings", AssignablePropertyType.Table)]
         public PoleSettings PoleOptions
         {
             get { return poleOptions_; }

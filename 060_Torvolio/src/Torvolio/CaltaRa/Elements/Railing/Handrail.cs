@@ -7,8 +7,6 @@ namespace Torvolio.CaltaRa.Elements.Railing
   using Torvolio.CyMath;
   using Torvolio.CyVisu.Public;
   using Torvolio.PrilaZo.Serialization;
-  using Torvolio.CyGUI.BaseControls;
-  using Torvolio.CyMath.Transformations;
   using System.Drawing.Design;
   using Torvolio.CyMath.Geo2D;
   using System.IO;
@@ -170,7 +168,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
     public override void CreateDefaultProfiles(double initWidth, double initHeight)
     {
       // ProfileType is set before the base call so that the base builds a rectangular profile.
-      ProfileType = ProfileType.Rectangle;
+      ProfileType = ProfileType.Rect;
       base.CreateDefaultProfiles(initWidth, initHeight);
       // The connector is derived from the main profile at a fifth of its size, for example a 0.05
       // by 0.05 rail gives a 0.01 by 0.01 connector.

@@ -1,17 +1,13 @@
 using System;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Util;
 using Torvolio.CyCatalog.Elements.Loaders;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Commands;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Controls.Filters;
-using Torvolio.CyGUI.Controls.Filters.Web;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.Serialization;
@@ -19,7 +15,6 @@ using Torvolio.CyVisu.Geometry;
 using Torvolio.CyVisu.Public;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinEditors;
-using Torvolio.CyMath.Sketch;
 using Torvolio.CyMath.Collections;
 using Torvolio.CaltaRa.Collections;
 

@@ -4,7 +4,6 @@ using System.ComponentModel.Design;
 using System.IO;
 using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Types;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyMath.Collections;
@@ -12,15 +11,12 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Globalization;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
-using Torvolio.CyVisu.Base;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Files;
 using Torvolio.CyVisu.Geometry;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.StringResources;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyMath;
-using Torvolio.CaltaRa.Elements.Util;
 using Torvolio.CaltaRa.Materials;
 
 namespace Torvolio.CaltaRa.Elements.Railing

@@ -1,13 +1,12 @@
 using System;
 using System.IO;
-using Torvolio.CaltaRa.Elements.Util;
 using Torvolio.CyCatalog.Elements.Loaders;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.IO;
@@ -16,8 +15,6 @@ using Torvolio.CyVisu.Public;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinEditors;
 using Torvolio.CaltaRa.Resources;
-using Torvolio.CyVisu.Drawing;
-using Torvolio.CyVisu.Selection;
 
 namespace Torvolio.CaltaRa.Elements.Railing
 {
@@ -99,7 +96,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
     /// <param name="height">height of the railing pole</param>
     public RailingPole(double height)
     {
-      ProfileType = ProfileType.Rotated;
+      ProfileType = ProfileType.Circle;
       CreateDefaultProfiles(RailingSegment.DefaultPoleWidth, RailingSegment.DefaultPoleWidth);
       BBox2 bbSize = profile.GetBBox();
       size = new Vector3(RailingSegment.DefaultPoleWidth, RailingSegment.DefaultPoleWidth, height);
@@ -122,7 +119,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 	{
 		get
 		{
-			if (ProfileType != ProfileType.Image)
+			if (ProfileType != ProfileType.Object3D)
 			{
 				BBox2 bbSize = profile.GetBBox();
 
@@ -170,7 +167,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 	}
 
     [AssignableProperty(typeof(ResourceHelper), "strBaseType", AssignablePropertyType.Editor)]
-    public CyCore.ProfileType BaseType
+    public ProfileType BaseType
 	{   
       get { 
           return mo_baseType; 

@@ -1,29 +1,21 @@
 using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
-using Torvolio.CaltaRa.Annotation;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements.PathConstruction;
-using Torvolio.CaltaRa.General;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Serializing;
-using Torvolio.CyCommand.Messages;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Util;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Linguistic;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Render;
-using Torvolio.CyVisu.Scene;
 
 namespace Torvolio.CaltaRa.Elements.Railing
 {
@@ -253,7 +245,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
             // Without a default segment, the last segment gets poles at both ends and every other
             // segment gets a start pole only.
-            PolePlaceOptions poleOption = (PolePlaceOptions)(props.PoleOptions.HasFlag(PoleSettings.WithPoles) ? (IsLastSegment ? PolePlaceOptions.Both : PolePlaceOptions.Start) : PolePlaceOptions.None);
+            PolePlaceOptions poleOption = (PolePlaceOptions)(props.PoleOptions.HasFlag(PoleSettings.WithPoles) ? (IsLastSegment ? PolePlaceOptions.Start | PolePlaceOptions.End : PolePlaceOptions.Start) : PolePlaceOptions.None);
 
             double poleOffset = poleOption.HasFlag(PolePlaceOptions.Start) ? (poleOption.HasFlag(PolePlaceOptions.End) ? _pole.Size.x * 2 : _pole.Size.x) : 0;
 
@@ -496,12 +488,12 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
             if (Filling.FillingType == FillingType.Grid || Filling.FillingType == FillingType.Horizontal)
             {
-                if (Filling.VerticalGrid.ProfileType == ProfileType.Object)
+                if (Filling.VerticalGrid.ProfileType == ProfileType.Object3D)
                 {
                     //make offset for the distance between the segment end and the pole
                     double stabLength = segLine.Length - (IsLastSegment ? _pole.Size.x : _pole.Size.x / 2);
                     double gridOffset = Filling.VerticalGrid.WithOffsetX ? Filling.VerticalGrid.Offset.x : 0;
-                    Poly3 horizontalPathLine = Filling.VerticalGrid.GetHorizontalSweepPath(segLine, false, false, IsLastSegment ? SegmentPosition.LastInPath : LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Regular, false);
+                    Poly3 horizontalPathLine = Filling.VerticalGrid.GetHorizontalSweepPath(segLine, false, false, IsLastSegment ? SegmentPosition.LastInPath : LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Inside, false);
                     if (horizontalPathLine == null)
                         return instances;
                     instances.AddRange(Filling.VerticalGrid.LoadNodes(
@@ -510,7 +502,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 }
             }
             if ((Filling.FillingType == FillingType.Grid || Filling.FillingType == FillingType.Vertical) &&
-                Filling.HorizontalGrid.ProfileType == ProfileType.Object)
+                Filling.HorizontalGrid.ProfileType == ProfileType.Object3D)
             {
                 double height = _size.z;
                 double handrailOffset = _railing.Height; 

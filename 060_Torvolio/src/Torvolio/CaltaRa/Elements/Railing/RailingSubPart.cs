@@ -13,8 +13,6 @@ using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyVisu.Geometry;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Scene;
-using Torvolio.CyVisu.Util;
 using static Torvolio.CyMath.Util;
 
 namespace Torvolio.CaltaRa.Elements.Railing
@@ -76,7 +74,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                         _objectNode = RailingLoader.LoadNode((Byte[])info.GetValue(infoEnum.Name, typeof(Byte[])));
                         // If the embedded 3D object cannot be loaded, the part falls back to the
                         // basic profile so it can still be drawn.
-                        if (_objectNode == null) _profileType = ProfileType.Basic;
+                        if (_objectNode == null) _profileType = ProfileType.Rect;
                         break;
                 }
             }
@@ -352,7 +350,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             initWidth = initWidth / 2;
             initHeight = initHeight / 2;
            
-                if (_profileType == ProfileType.Basic)
+                if (_profileType == ProfileType.Rect)
                 {
                     Ellipse2 newPoly = new Ellipse2(Vector2.zeroVector, initWidth, initHeight);
                     profile = new Profile2(newPoly.Discretize());

@@ -153,7 +153,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
 		private int GetMaterialId(RoofCrease crease)
 		{
-			return roofElement.cpf;
+			return roofElement.matCladding;
 		}
 
 		private VertexPoly3 ToVertexPoly(Poly3 polygon)
@@ -220,8 +220,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					Poly3 reversed = new Poly3(polygon);
 					reversed.Points.Reverse();
 					faces.Add(reversed);
-					flatSolid.Construct(faces, roofElement.cpg);
-					AECRoofElement.DiffHoleSolids(polygon, roofElement.cpg, ref flatSolid);
+					flatSolid.Construct(faces, roofElement.matCladding);
+					AECRoofElement.DiffHoleSolids(polygon, roofElement.matCladding, ref flatSolid);
 					return flatSolid;
 				}
 				RoofCrease.GetCreaseDataRef(polygon);
@@ -261,8 +261,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				}
 				if (faces.Count > 0) {
 					Solid solid = new Solid();
-					solid.Construct(faces, roofElement.cpg);
-					AECRoofElement.DiffHoleSolids(polygon, roofElement.cpg, ref solid);
+					solid.Construct(faces, roofElement.matCladding);
+					AECRoofElement.DiffHoleSolids(polygon, roofElement.matCladding, ref solid);
 					return solid;
 				}
 				return null;
@@ -1095,7 +1095,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				// The beam is shifted sideways by the shift value so the valley line sits where
 				// the two projected halves meet, rather than at the beam's centre.
 				beamMatrix = Matrix34.Translation(0.0, shift, 0.0) * beamMatrix;
-				NcNode valleyNode = parent.CreateBeamNode(true, "valleyMetal", beamMatrix, eAxisPosture.eAP_XPY, valleyRay.Dir.Length, totalWidth, roofElement.RoofProps.CladdingProps.CladdingThickness + roofElement.RoofProps.CladdingProps.ValleyFlushingWidth, roofElement.cpl);
+				NcNode valleyNode = parent.CreateBeamNode(true, "valleyMetal", beamMatrix, eAxisPosture.eAP_XPY, valleyRay.Dir.Length, totalWidth, roofElement.RoofProps.CladdingProps.CladdingThickness + roofElement.RoofProps.CladdingProps.ValleyFlushingWidth, roofElement.matCladding);
 				if (valleyNode == null) {
 					return null;
 				}
@@ -1436,7 +1436,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					NcNode valleyNode = valleyRay.Tag as NcNode;
 					NcPage page = ((NcBaseNode)valleyNode).Tag as NcPage;
 					CyRoofEdge valleyEdge = page.Tag as CyRoofEdge;
-					ae.az cutter = new ae.az(new Vector2(page.sizeY, roofElement.RoofProps.CladdingProps.ValleyFlushingThickness));
+					ae.DormerRafterAxisBlock cutter = new ae.DormerRafterAxisBlock(new Vector2(page.sizeY, roofElement.RoofProps.CladdingProps.ValleyFlushingThickness));
 					PlanePN leftPlane = new PlanePN();
 					PlanePN rightPlane = new PlanePN();
 					if (!cutter.ComputeCutPlanes(valleyEdge, ref cutRay, ref leftPlane, ref rightPlane)) {
@@ -1449,7 +1449,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					NcNode metalNode = ((NcBaseTree)metalTree).Root.InsertBough(valleyNode);
 					double height = ((NcBaseObj)metalNode).GetParaDouble("HZ");
 					((NcBaseObj)metalNode).SetParaDouble("HZ", height + 0.0);
-					((NcBaseObj)metalNode).MaterialID = roofElement.cpf;
+					((NcBaseObj)metalNode).MaterialID = roofElement.matCladding;
 					metalNode.TransformCoordinates(true, Matrix34.Translation(0.0, 0.0, 0.0 - 0.0) * ((NcBaseObj)valleyNode).ComputeGlobalMatrix());
 					// The second saw pass uses planes moved a further 0.02 and is taken from the
 					// ML reference page instead of BP.
@@ -1471,10 +1471,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			try {
 				metalTree = new NcTree();
 				// The templates are created once per call and placed for each edge.
-				NcNode gutterTemplate = NcTree.CreateTemplateRaingutter("GUTTER", roofElement.RoofProps.CladdingProps.GutterDiameter, 0.005, roofElement.cpi);
-				NcNode ridgeTemplate = NcTree.CreateTemplateRidgeTile("RTILE", roofElement.RoofProps.CladdingProps.RidgeTilesDiameter, roofElement.cpj);
-				NcNode leftVergeTemplate = NcTree.CreateTemplateVergeTile("LEFT", 0, 0.05, 0.08, 0.005, roofElement.cpk);
-				NcNode rightVergeTemplate = NcTree.CreateTemplateVergeTile("RIGHT", 1, 0.05, 0.08, 0.005, roofElement.cpk);
+				NcNode gutterTemplate = NcTree.CreateTemplateRaingutter("GUTTER", roofElement.RoofProps.CladdingProps.GutterDiameter, 0.005, roofElement.matRainGutter);
+				NcNode ridgeTemplate = NcTree.CreateTemplateRidgeTile("RTILE", roofElement.RoofProps.CladdingProps.RidgeTilesDiameter, roofElement.matRidgeTile);
+				NcNode leftVergeTemplate = NcTree.CreateTemplateVergeTile("LEFT", 0, 0.05, 0.08, 0.005, roofElement.matVergeTile);
+				NcNode rightVergeTemplate = NcTree.CreateTemplateVergeTile("RIGHT", 1, 0.05, 0.08, 0.005, roofElement.matVergeTile);
 				RayXYZArray gutterRays = new RayXYZArray();
 				RayXYZArray valleyRays = new RayXYZArray();
 				// Gutters come from type 1 edges, ridge tiles from types 2, 6 and 7 (except with

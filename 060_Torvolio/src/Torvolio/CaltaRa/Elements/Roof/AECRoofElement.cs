@@ -12,7 +12,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
-using Torvolio.CyMath.Functions;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyGUI.Base;
@@ -22,16 +21,12 @@ using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyNcStruct.CAM.CncSaws;
 using Torvolio.CyRoof;
 
 using Torvolio.CyCore.Quantities;
 
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.App;
-using Torvolio.CaltaRa.Catalogs;
-using Torvolio.CaltaRa.Properties;
-using Torvolio.CaltaRa.CNC;
+using ad;
 
 namespace Torvolio.CaltaRa.Elements.Roof
 {
@@ -641,9 +636,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     section.ParentObject = this;
                     // go through the crease list and update the missing references
                     section.SetParents();
-                    if (section.cyr != null)
+                    if (section.dormers != null)
                     {
-                        foreach (IBaseObject ibo in section.cyr)
+                        foreach (IBaseObject ibo in section.dormers)
                         {
                             BaseDormer baseDormer = (BaseDormer)ibo;
                             baseDormer.ParentSection = section;
@@ -1694,9 +1689,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 {
                     foreach (RoofSection rs in RoofProps.RoofSections)
                     {
-                        if (rs.cyr != null)
+                        if (rs.dormers != null)
                         {
-                            foreach (IBaseObject ibo in rs.cyr)
+                            foreach (IBaseObject ibo in rs.dormers)
                             {
                                 BaseDormer baseDormer = (BaseDormer)ibo;
                                 Poly3List dormerBase = baseDormer.GetBasePolygon(roofLayer, roofLayer.Min.z - 1.0);

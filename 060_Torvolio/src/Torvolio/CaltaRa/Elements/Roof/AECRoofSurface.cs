@@ -8,7 +8,6 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Private.Struct;
 
 namespace Torvolio.CaltaRa.Elements.Roof
 {

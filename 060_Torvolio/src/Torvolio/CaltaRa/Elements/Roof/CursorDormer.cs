@@ -9,7 +9,6 @@ using Torvolio.CyCore.UI.Private;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Private.Struct;
 using Torvolio.CyVisu.Public;
 
 namespace Torvolio.CaltaRa.Elements.Roof

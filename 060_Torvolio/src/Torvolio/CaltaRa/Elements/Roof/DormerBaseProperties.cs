@@ -8,8 +8,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct.Solids;
 using Torvolio.CyRoof;
-using Torvolio.CyRoof.Shapes;
-using Torvolio.CyRoof.Wall;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.Preview;
@@ -28,7 +26,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		/// The shape object is chosen by dormerType in CreateDormerShape. Every constructor
 		/// rebuilds it last, so it matches the type it was built with.
 		/// </summary>
-		private ae.aj dormerShape;
+		private DormerBaseCreator dormerShape;
 
 		private eDormerTypes dormerType;
 
@@ -251,12 +249,12 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			get
 			{
-				return czw;
+				return _roofElem;
 			}
 			set
 			{
 				// Anything that is not an AECRoofElement is stored as null.
-				czw = value as AECRoofElement;
+				_roofElem = value as AECRoofElement;
 			}
 		}
 
@@ -264,16 +262,16 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			// Does nothing until a preview control is attached; the preview dormer is made once
 			// and then reused.
-			if (czv != null)
+			if (_preview3D != null)
 			{
-				if (czw == null)
+				if (_roofElem == null)
 				{
-					czw = new BaseDormer(this);
-					czv.Tag = czw;
+					_roofElem = new BaseDormer(this);
+					_preview3D.Tag = _roofElem;
 				}
-				czv.Scene.ClearScene();
-				czv.Scene.AddObject(czw.CreateVisualizationObject());
-				czv.ShowAll();
+				_preview3D.Scene.ClearScene();
+				_preview3D.Scene.AddObject(_roofElem.CreateVisualizationObject());
+				_preview3D.ShowAll();
 			}
 		}
 
@@ -281,22 +279,22 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			try
 			{
-				if (czv != null)
+				if (_preview3D != null)
 				{
-					if (czw == null)
+					if (_roofElem == null)
 					{
-						czw = new BaseDormer(this);
-						czv.Tag = czw;
+						_roofElem = new BaseDormer(this);
+						_preview3D.Tag = _roofElem;
 					}
 					else
 					{
 						// An existing preview object is updated in place; a new one is made from
 						// this data already.
-						czw.ApplyDataToObject(this, eventArgs);
+						_roofElem.ApplyDataToObject(this, eventArgs);
 					}
-					czv.Scene.ClearScene();
-					czv.Scene.AddObject(czw.CreateVisualizationObject());
-					czv.Refresh();
+					_preview3D.Scene.ClearScene();
+					_preview3D.Scene.AddObject(_roofElem.CreateVisualizationObject());
+					_preview3D.Refresh();
 				}
 			}
 			catch (Exception e)
@@ -489,25 +487,25 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			switch (dormerType)
 			{
 			case eDormerTypes.Shed:
-				dormerShape = new ae.aw(this);
+				dormerShape = new ae.RoofDormerPropertiesLambda(this);
 				break;
 			case eDormerTypes.Eyebrow:
-				dormerShape = new ae.al(this);
+				dormerShape = new DormerBaseCreatorEYEBROW(this);
 				break;
 			case eDormerTypes.Trapezoidal:
-				dormerShape = new ae.ax(this);
+				dormerShape = new ae.RoofDormerPropertiesMu(this);
 				break;
 			case eDormerTypes.Arc:
-				dormerShape = new ae.ak(this);
+				dormerShape = new DormerBaseCreatorARC(this);
 				break;
 			case eDormerTypes.Hip:
-				dormerShape = new ae.at(this);
+				dormerShape = new ae.RoofDormerPropertiesGamma(this);
 				break;
 			case eDormerTypes.Triangle:
-				dormerShape = new ae.ay(this);
+				dormerShape = new ae.RoofDormerPropertiesNu(this);
 				break;
 			default:
-				dormerShape = new ae.ar(this);
+				dormerShape = new DormerBaseCreatorFLAT(this);
 				break;
 			}
 		}
@@ -804,7 +802,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 		}
 
-		internal ae.aj DormerShape
+		internal DormerBaseCreator DormerShape
 		{
 			get
 			{

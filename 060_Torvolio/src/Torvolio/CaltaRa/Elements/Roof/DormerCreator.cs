@@ -3,11 +3,9 @@ using System.Windows.Forms;
 using System.Xml.Serialization;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Base;
 using Torvolio.PrilaZo.Configuration;
 
 using Torvolio.CyMath;
-using Torvolio.CyMath.Base;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 
@@ -21,18 +19,11 @@ using Torvolio.CyCatalog;
 using Torvolio.CyVisu;
 
 using Torvolio.CyGUI;
-using Torvolio.CyGUI.Rendering;
-using Torvolio.CyGUI.Rendering.Styles;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Modifier;
-using Torvolio.CyGUI.Creators;
 
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Actions;
-using Torvolio.CaltaRa.Dialogs;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Layer;
-using Torvolio.CaltaRa.Geometry;
 
 using Torvolio.CaltaRa.Elements.Roof;
 

@@ -2,7 +2,6 @@ namespace Torvolio.CaltaRa.Elements.Roof
 {
     using Torvolio.CaltaRa.Elements.Layer;
     using Torvolio.CaltaRa.Elements.Wall;
-    using Torvolio.CaltaRa.High;
     using Torvolio.CaltaRa.Model;
     using Torvolio.CyCatalog.Modify;
     using Torvolio.CyCore;
@@ -12,23 +11,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
     using Torvolio.CyCore.Cursors;
     using Torvolio.CyCore.Tools;
     using Torvolio.CyGUI.Base;
-    using Torvolio.CyGUI.Base.Update;
-    using Torvolio.CyGUI.Collections;
-    using Torvolio.CyGUI.Surface;
-    using Torvolio.CyGUI.Surface.Base;
-    using Torvolio.CyGUI.Surface.Collections;
-    using Torvolio.CyGUI.Surface.Csg3D;
-    using Torvolio.CyGUI.Wnd;
     using Torvolio.CyMath;
     using Torvolio.CyMath.Collections;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.CyMath.Geo3D;
-    using Torvolio.CyMath.Geo3D.Poly3ExtensionMethods;
     using Torvolio.CyRoof;
     using Torvolio.PrilaZo;
     using Torvolio.PrilaZo.Configuration;
     using Torvolio.CyVisu;
-    using Torvolio.CyVisu.Material;
     using Infragistics.Win.UltraWinTree;
     using System;
     using System.Collections.Generic;

@@ -8,8 +8,6 @@ using Torvolio.CyCore.Data;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Vector;
-using Torvolio.CyMath.Matrix;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyRoof;
 

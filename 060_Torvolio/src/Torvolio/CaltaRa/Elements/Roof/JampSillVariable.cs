@@ -2,16 +2,13 @@ using System.Drawing.Design;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Data;
-using Torvolio.CaltaRa.Data;
 using Torvolio.CyCore.Document;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CaltaRa.Undo;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.TransactionMatrix;
 
 namespace Torvolio.CaltaRa.Elements.Roof
 {

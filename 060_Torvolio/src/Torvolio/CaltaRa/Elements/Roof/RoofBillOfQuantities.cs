@@ -7,7 +7,6 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyGUI.PlugInUtil;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Settings;

@@ -8,7 +8,6 @@ using Torvolio.CyCore.Utility;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.TransactionMatrix;
 
 namespace Torvolio.CaltaRa.Elements.Roof
 {

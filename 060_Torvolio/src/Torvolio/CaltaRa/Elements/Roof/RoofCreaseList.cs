@@ -11,7 +11,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
   /// Represents a strongly typed list of <see cref="RoofCrease"/>s that can be accessed by index.
   /// </summary>
   [Serializable]
-  public class RoofCreaseList : IRoofCreaseList, ICloneable
+  public class RoofCreaseList : IRoofCreaseList, IList, ICloneable
   {
     #region constructors and destructors
 
@@ -567,7 +567,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
     /// </returns>
     IEnumerator IEnumerable.GetEnumerator()
     {
-      return GetEnumerator();
+      return (IEnumerator)GetEnumerator();
     }
 
     /// <summary>
@@ -1047,7 +1047,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
     }
 
     [Serializable]
-    private sealed class Enumerator : IRoofCreaseEnumerator
+    private sealed class Enumerator : IRoofCreaseEnumerator, IEnumerator
     {
       #region constructors and destructors
 

@@ -178,7 +178,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         pA.GetDistanceTo(pB),
                         cornice.BoardWidth,
                         BEAM_HEIGHT,
-                        RoofElement.BeamMaterial);
+                        RoofElement.matPrincipalCornice);
                 }
                 else
                 {
@@ -190,7 +190,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         pA.GetDistanceTo(pB),
                         cornice.BoardWidth,
                         BEAM_HEIGHT,
-                        RoofElement.BeamMaterial);
+                        RoofElement.matPrincipalCornice);
                 }
 
                 if (cornice.Typ == ePrincipalCorniceType.Typ1 || (cornice.Typ == ePrincipalCorniceType.Typ3 && hortBoard != null))
@@ -274,7 +274,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 length,
                                 width,
                                 property.BoardWidth,
-                                RoofElement.BeamMaterial);
+                                RoofElement.matPrincipalCornice);
                         }
                         break;
                     case ePrincipalCorniceType.Typ2:
@@ -302,7 +302,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 length,
                                 width,
                                 property.BoardWidth,
-                                RoofElement.BeamMaterial);
+                                RoofElement.matPrincipalCornice);
 
                             mtx = matExtended;
 
@@ -314,7 +314,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 length,
                                 property.BoardWidth,
                                 property.Height,
-                                RoofElement.BeamMaterial);
+                                RoofElement.matPrincipalCornice);
                         }
                         break;
                 }
@@ -470,7 +470,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 length,
                                 property.BoardWidth,
                                 property.Height,
-                                RoofElement.BeamMaterial);
+                                RoofElement.matPrincipalCornice);
 
                             // The soffit board hangs behind the front board: it is moved in by one
                             // board width and down to 0.005 under the front board height.
@@ -486,7 +486,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                     eAxisPosture.POSTURE_RECT,
                                     length, diff,
                                     property.BoardWidth,
-                                    RoofElement.BeamMaterial);
+                                    RoofElement.matPrincipalCornice);
                             }
                         }
                         break;
@@ -509,7 +509,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 length,
                                 property.BoardWidth,
                                 height1,
-                                RoofElement.BeamMaterial);
+                                RoofElement.matPrincipalCornice);
 
                             double height2 = (property.Height - 0.005) / CyMath.Util.Sin(angle1);
                             double diffAngle = angle - creaseData.Pitch;
@@ -536,7 +536,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                     length,
                                     width,
                                     property.BoardWidth,
-                                    RoofElement.BeamMaterial);
+                                    RoofElement.matPrincipalCornice);
                             }
                         }
                         break;
@@ -552,7 +552,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 length,
                                 property.BoardWidth,
                                 property.Height,
-                                RoofElement.BeamMaterial);
+                                RoofElement.matPrincipalCornice);
 
                             double height = property.Height - 0.005;
                             // This offset pair is the lower back corner of a front board tilted by
@@ -573,7 +573,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                     eAxisPosture.POSTURE_RECT,
                                     length, diff,
                                     property.BoardWidth,
-                                    RoofElement.BeamMaterial);
+                                    RoofElement.matPrincipalCornice);
                             }
                         }
                         break;
@@ -687,11 +687,11 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 // cap below is created under it rather than under the caller's node.
                 mainNode = mainNode.CreateLogicalNode("principalCornice");
 
-                if (RoofElement.AboveRaftersHelpElement == null)
-                    RoofElement.AboveRaftersHelpElement = new RoofSolidHelpElement(eRoofSolidTyp.AboveRafters, RoofElement.CreateRoofSolid(false, false), null, 0, true);
+                if (RoofElement.aboveRaftersCaddingHelpElement == null)
+                    RoofElement.aboveRaftersCaddingHelpElement = new RoofSolidHelpElement(eRoofSolidTyp.AboveRafters, RoofElement.CreateRoofSolid(false, false), null, 0, true);
                 // The template used for subtraction is the solid above the rafters; it is built
                 // once and kept on the roof element.
-                MipNode = NcTree.CreateTemplateCySolid("DIFF", RoofElement.AboveRaftersHelpElement.theSolid);
+                MipNode = NcTree.CreateTemplateCySolid("DIFF", RoofElement.aboveRaftersCaddingHelpElement.theSolid);
 
                 Poly3List surfaces = RoofElement.GetRoofPolygons(RoofElement.Roof);
 

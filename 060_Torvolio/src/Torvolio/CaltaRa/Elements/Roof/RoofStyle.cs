@@ -9,16 +9,12 @@ using Torvolio.CyVisu.Public;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
-using Torvolio.AECCore.Elements;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyNcStruct.Boundings;
-using Torvolio.CyNcStruct.Lib2D;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.AECCatalog;
 
 // Preview:
 using Torvolio.CyNcStruct.Lib3D;
@@ -221,12 +217,12 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			get
 			{
-				return ownerObjectPreview;
+				return _roofElem;
 			}
 			set
 			{
 				// Anything other than an AECRoofElement is stored as null.
-				ownerObjectPreview = value as AECRoofElement;
+				_roofElem = value as AECRoofElement;
 			}
 		}
 

@@ -248,11 +248,11 @@ namespace Torvolio.CaltaRa.Elements.Roof
             {
                 foreach (RoofSection dormerSection in dormerSections)
                 {
-                    if (dormerSection.cyr != null)
+                    if (dormerSection.dormers != null)
                     {
-                        foreach (IBaseObject baseObj in dormerSection.cyr)
+                        foreach (IBaseObject baseObj in dormerSection.dormers)
                         {
-                            // Every entry in cyr is cast directly to BaseDormer, so any other
+                            // Every entry in dormers is cast directly to BaseDormer, so any other
                             // IBaseObject type in that collection throws InvalidCastException.
                             BaseDormer dormer = (BaseDormer)baseObj;
                             allSections.AddRange(dormer.bul());
@@ -288,9 +288,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 RoofSection.CopyValuesTo(rs, destrs);
                 destination.AddSection(destrs);
 
-                if (rs.cyr != null)
+                if (rs.dormers != null)
                 {
-                    foreach (IBaseObject baseObj in rs.cyr)
+                    foreach (IBaseObject baseObj in rs.dormers)
                     {
                         BaseDormer dormer = (BaseDormer)baseObj;
 
@@ -337,7 +337,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     }
 
                     Poly3List surfaces = new Poly3List();
-                    Roof.Create.GetRoofSurfaces(mat, roofSecEnum.Current, surfaces);
+                    ae.RafterGroup.GetRoofSurfaces(mat, roofSecEnum.Current, surfaces);
 
                     // With NoDormer set, only the first surface decides whether the whole batch
                     // for the section is kept. Surfaces that are not CyRoofSurface, or an empty

@@ -3,11 +3,9 @@ using System.Windows.Forms;
 using System.Runtime.Serialization;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Base;
 using Torvolio.PrilaZo.Configuration;
 
 using Torvolio.CyMath;
-using Torvolio.CyMath.Base;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 

@@ -3,11 +3,9 @@ using System.Runtime.Serialization;
 
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialogs;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Extensions;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyVisu.Files;
 using Torvolio.CyVisu.Public;

@@ -5,8 +5,6 @@ using System.Windows.Forms;
 
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialogs;
-using Torvolio.CyGUI.UIControls.Base;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;

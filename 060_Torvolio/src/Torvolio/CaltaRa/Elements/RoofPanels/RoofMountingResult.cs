@@ -73,7 +73,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 				// The version checked here is the one registered for this type, not a value read
 				// from the stream. The four real values are read only when it is above 1, and the
 				// lower horizontal axes only when it is above 2.
-				int cv = CyUtil.Serialization.Util.GetCurrentClassVersion(this.GetType().FullName);
+				int cv = Torvolio.PrilaZo.Serialization.Util.GetCurrentClassVersion(this.GetType().FullName);
 				if (cv > 1)
 				{
 					realMidSpan = info.GetDouble("realMidSpan");

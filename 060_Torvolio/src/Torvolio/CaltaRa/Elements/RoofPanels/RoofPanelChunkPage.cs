@@ -21,6 +21,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 	using Torvolio.CyGUI.Controls;
 	using Torvolio.CaltaRa.Elements.Openings;
 	using System.Drawing;
+	using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
 	/// <summary>
 	/// Chunk page that edits a roof panel's outline polygon, position type, panel type and peak

@@ -4,7 +4,6 @@ using System.Runtime.Serialization;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.UIControls.Base;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;

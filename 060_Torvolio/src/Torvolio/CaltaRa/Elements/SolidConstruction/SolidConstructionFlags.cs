@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Model;
 
 namespace Torvolio.CaltaRa.Elements.SolidConstruction
 {

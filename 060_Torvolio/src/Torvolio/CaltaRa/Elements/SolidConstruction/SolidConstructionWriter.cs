@@ -18,7 +18,6 @@ using Torvolio.CaltaRa.Elements.SolidConstruction;
 
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.SceneObjects;
 using Torvolio.CyVisu.Files;
 
 namespace Torvolio.CaltaRa.Elements.SolidConstruction

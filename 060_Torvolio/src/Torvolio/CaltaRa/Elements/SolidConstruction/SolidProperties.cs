@@ -4,9 +4,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CySolid.Csg;
 using Torvolio.PrilaZo;
 using Torvolio.Preview;
-using Torvolio.CaltaRa.Elements.Base;
-using Torvolio.CaltaRa.Catalog.Base;
-using Torvolio.CaltaRa.CatalogRoutines;
 
 namespace Torvolio.CaltaRa.Elements.SolidConstruction
 {

@@ -5,14 +5,12 @@ using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Collections.Visitors;
 using Torvolio.CyCore.Controls;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Resources;
-using Torvolio.CyGUI.Widgets;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyNcStruct;
@@ -23,7 +21,6 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
-using Torvolio.CyVisu.Controls;
 using Torvolio.CyVisu.Public;
 
 namespace Torvolio.CaltaRa.Elements.SolidConstruction

@@ -3,7 +3,6 @@ using System.Runtime.Serialization;
 using Torvolio.CyCore.Base;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
-using Torvolio.Torvolio.Base;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Text;
 

@@ -1,22 +1,15 @@
 using System;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
-using Torvolio.Torvolio;
-using Torvolio.Torvolio.Base;
-using Torvolio.CaltaRa.Settings;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.GUI;
-using Torvolio.CaltaRa.GUI.Elements;
 using Torvolio.CyCore.Base;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.PlugIn;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.SaveLoad;
 
 
 namespace Torvolio.CaltaRa.Elements.Stair

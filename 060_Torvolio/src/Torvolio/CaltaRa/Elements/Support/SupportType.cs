@@ -1,18 +1,13 @@
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Catalog;
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Public;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Extruder;
-using Torvolio.CyMath.Geometry;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.Model.Type;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Model;
 
 namespace Torvolio.CaltaRa.Elements.Support
 {

@@ -7,7 +7,6 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Util;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.PrilaZo.Configuration;
 

@@ -1,7 +1,5 @@
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.ViewMap;
-using Torvolio.CyGUI.Input;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;

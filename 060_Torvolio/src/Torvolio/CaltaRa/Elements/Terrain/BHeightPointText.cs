@@ -9,22 +9,13 @@ using Torvolio.CyCore.Axis.Rules;
 using System.Runtime.Serialization;
 using Torvolio.CyCatalog.BaseIfc.CatalogEntries;
 using Torvolio.CyMath;
-using Torvolio.CyMath.Exceptions;
 using Torvolio.CyCore.Undo;
 using Torvolio.CyCore.Visitors;
 using Torvolio.CyCore.Attributes;
-using Torvolio.CyGUI.Gripping;
 using Torvolio.CyCatalog.DB;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Ifc;
-using Torvolio.Ifc.StepParser.IO.Schema;
-using Torvolio.Ifc.Document;
-using Torvolio.Ifc.Generated.Entities;
-using Torvolio.Ifc.Generated.ValueTypes;
 using Torvolio.CyGUI.Base;
-using Torvolio.ccUtil.UnitsWrapper;
-using Torvolio.ccUtil.Localization;
-using Torvolio.ccUtil.Serialization;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {
@@ -67,8 +58,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			switch (nameCase) 
 			{
-				case TypeNameCase.Nominative: return ResourceHelper.GetString("strTerrainHeightTextSingular");
-				case TypeNameCase.Nominative_Plural: return ResourceHelper.GetString("strTerrainHeightPlural");
+				case TypeNameCase.Singular: return ResourceHelper.GetString("strTerrainHeightTextSingular");
+				case TypeNameCase.Plural: return ResourceHelper.GetString("strTerrainHeightPlural");
 				case TypeNameCase.Genitive: return ResourceHelper.GetString("strTerrainHeightGenitive");
 				// Other cases fall back to the base class's type name.
 				default: return base.GetTypeName(nameCase);

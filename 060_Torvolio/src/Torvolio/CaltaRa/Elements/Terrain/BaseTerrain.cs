@@ -17,7 +17,7 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CySolid;
@@ -31,6 +31,7 @@ using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.SceneGraph;
 
 using Torvolio.CaltaRa.Model;
+using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
 #endregion
 
@@ -234,7 +235,7 @@ using Torvolio.CaltaRa.Model;
     /// <returns>Type name of the Element</returns>
     public override string GetTypeName(TypeNameCase nameCase)
     {
-      if (nameCase == TypeNameCase.UpperSingular)
+      if (nameCase == TypeNameCase.Singular)
         return ResourceHelper.GetString("strTerrain");
 
       return base.GetTypeName(nameCase);

@@ -10,7 +10,6 @@ using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyGUI.Services;
 
 using System;
 using System.Collections.Generic;
@@ -54,7 +53,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public override string GetTypeName(TypeNameCase nameCase)
 		{
-			if (nameCase == TypeNameCase.NAME)
+			if (nameCase == TypeNameCase.Singular)
 				return ResourceHelper.GetString("strTerrainArea");
 			else
 				return base.GetTypeName(nameCase);

@@ -24,8 +24,6 @@ using System.IO;
 using System.Runtime.Serialization;
 using System.Text;
 using System.Windows.Forms;
-using Torvolio.CyGUI.Services;
-using Torvolio.CyGUI.Editors.ConstraintGDE;
 #endregion
 
 namespace Torvolio.CaltaRa.Elements.Terrain
@@ -49,7 +47,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		#region Protected Methods
 		public override string GetTypeName(TypeNameCase nameCase)
 		{
-			if (nameCase == TypeNameCase.NAME)
+			if (nameCase == TypeNameCase.Singular)
 				return ResourceHelper.GetString("strTerrainElement");
 			else
 				return base.GetTypeName(nameCase);

@@ -1,22 +1,19 @@
 using System;
 using System.Runtime.Serialization;
 
-using Torvolio.CaltaRa.Materials;       // for "AECMaterial"
-using Torvolio.CyCore;                // for "Document", "VisuMaterial"usw.
-using Torvolio.CyGUI.Base;            // for "IDisplayNames", "ICyDialogPageProvider", "ICyDialogDefaultsProvider", ...
-using Torvolio.CyGUI.Drawing;         // for "LineProperties", "FillProperties".
-using Torvolio.CyMath;                // for "Plane", "Matrix4", "Vector3", ...
-using Torvolio.CyMath.Collections;    // for "Transform3DList", "Vector3List"
-using Torvolio.CyMath.Geo3D;          // for "Line3", "Poly3".
-using Torvolio.PrilaZo;                // for "CyProtectedException"
-using Torvolio.PrilaZo.Attributes;     // for "AssignablePropertyAttribute", "ClassVersionAttribute"
-using Torvolio.PrilaZo.Configuration;  // for "CyConfigCategory"
-using Torvolio.Preview;               // for "TorvolioPreview"
+using Torvolio.CaltaRa.Materials; // for "AECMaterial"
+using Torvolio.CyCore; // for "Document", "VisuMaterial"usw.
+using Torvolio.CyGUI.Base; // for "IDisplayNames", "ICyDialogPageProvider", "ICyDialogDefaultsProvider", ...
+using Torvolio.CyGUI.Drawing; // for "LineProperties", "FillProperties".
+using Torvolio.CyMath; // for "Plane", "Matrix4", "Vector3", ...
+using Torvolio.CyMath.Collections; // for "Transform3DList", "Vector3List"
+using Torvolio.CyMath.Geo3D; // for "Line3", "Poly3".
+using Torvolio.PrilaZo; // for "CyProtectedException"
+using Torvolio.PrilaZo.Attributes; // for "AssignablePropertyAttribute", "ClassVersionAttribute"
+using Torvolio.PrilaZo.Configuration; // for "CyConfigCategory"
+using Torvolio.Preview; // for "TorvolioPreview"
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyGUI.CyDataDialog;
-using Torvolio.CyGUI.CyPageControls;
-using Torvolio.CyUndo;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

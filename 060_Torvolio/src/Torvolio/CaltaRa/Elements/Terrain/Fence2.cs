@@ -638,7 +638,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 								FillingType.Vertical => fenceProps.DefaultSegment.Filling.HorizontalGrid,
 								_ => null,
 							};
-							if (grid != null && grid.ProfileType == ProfileType.File)
+							if (grid != null && grid.ProfileType == ProfileType.Object3D)
 							{
 								// The shared default grid node is used when the segment has been
 								// edited, or when it has the same file and node size as the
@@ -659,7 +659,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 							}
 							bool placePole = segment.PlacePole(fenceProps.PoleOptions, fenceProps.Path.Count, true, fenceProps.PoleOffset > 1e-5);
 							bool placeLastPole = segment.PlacePole(fenceProps.PoleOptions, fenceProps.Path.Count, false, fenceProps.PoleOffset > 1e-5);
-							if (((fenceProps.PoleOptions.HasFlag(PoleSettings.WithPoles) | placePole) || placeLastPole) && segment.Pole.ProfileType == ProfileType.File)
+							if (((fenceProps.PoleOptions.HasFlag(PoleSettings.WithPoles) | placePole) || placeLastPole) && segment.Pole.ProfileType == ProfileType.Object3D)
 							{
 								ISceneNode sceneNode = null;
 								if (placePole)
@@ -875,11 +875,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				foreach (RailingSegment item in segmentList)
 				{
-					if (item.Filling.HorizontalGrid.ProfileType != ProfileType.File)
+					if (item.Filling.HorizontalGrid.ProfileType != ProfileType.Object3D)
 					{
 						item.Filling.HorizontalGrid.ObjectFile = item.Filling.HorizontalGrid.DefaultObjectFile;
 					}
-					if (item.Filling.VerticalGrid.ProfileType != ProfileType.File)
+					if (item.Filling.VerticalGrid.ProfileType != ProfileType.Object3D)
 					{
 						item.Filling.VerticalGrid.ObjectFile = item.Filling.VerticalGrid.DefaultObjectFile;
 					}
@@ -887,7 +887,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						FillingType.Horizontal => item.Filling.VerticalGrid,
 						_ => item.Filling.HorizontalGrid,
 					};
-					if (railingBarGrid != null && railingBarGrid.ProfileType == ProfileType.File && !File.Exists(railingBarGrid.ObjectFile))
+					if (railingBarGrid != null && railingBarGrid.ProfileType == ProfileType.Object3D && !File.Exists(railingBarGrid.ObjectFile))
 					{
 						railingBarGrid.ObjectFile = railingBarGrid.ObjectFile;
 					}

@@ -8,7 +8,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo.Collections;
 using Torvolio.PrilaZo.Configuration;
@@ -470,7 +470,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			width = 0.1;
 			height = 0.2;
-			ProfileType = ProfileType.Normal;
+			ProfileType = ProfileType.Rect;
 
 			SegmentLength = 0.5;
 		}

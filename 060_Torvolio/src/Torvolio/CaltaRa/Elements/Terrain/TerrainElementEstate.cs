@@ -1,37 +1,31 @@
 using System;
-using System.ComponentModel;     // for DisplayNameAttribute, CategoryAttribute, DescriptionAttribute, ...
-using System.Collections;        // for "IList"
+using System.ComponentModel; // for DisplayNameAttribute, CategoryAttribute, DescriptionAttribute, ...
+using System.Collections; // for "IList"
 using System.Runtime.Serialization;
 
-using Torvolio.CaltaRa.Materials;       // for "AECMaterial"
-using Torvolio.CyCore;                // for "Document", "VisuMaterial"usw.
+using Torvolio.CaltaRa.Materials; // for "AECMaterial"
+using Torvolio.CyCore; // for "Document", "VisuMaterial"usw.
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.V2D;            // for "V2DObjectBehaviorFlags"
-using Torvolio.CyGUI.Base;            // for "IDisplayNames", "ICyDialogPageProvider", "ICyDialogDefaultsProvider", ...
-using Torvolio.CyGUI.Drawing;         // for "LineProperties", "FillProperties".
-using Torvolio.CyMath;                // for "Plane", "Matrix4", "Vector3", ...
-using Torvolio.CyMath.Collections;    // for "Transform3DList", "Vector3List"
-using Torvolio.CyMath.Geo2D;          // for "Poly2".
-using Torvolio.CyMath.Geo3D;          // for "Line3", "Poly3".
+using Torvolio.CyCore.V2D; // for "V2DObjectBehaviorFlags"
+using Torvolio.CyGUI.Base; // for "IDisplayNames", "ICyDialogPageProvider", "ICyDialogDefaultsProvider", ...
+using Torvolio.CyGUI.Drawing; // for "LineProperties", "FillProperties".
+using Torvolio.CyMath; // for "Plane", "Matrix4", "Vector3", ...
+using Torvolio.CyMath.Collections; // for "Transform3DList", "Vector3List"
+using Torvolio.CyMath.Geo2D; // for "Poly2".
+using Torvolio.CyMath.Geo3D; // for "Line3", "Poly3".
 using static Torvolio.CyMath.Util;
-using Torvolio.PrilaZo;                // for "CyProtectedException"
-using Torvolio.PrilaZo.Attributes;     // for "AssignablePropertyAttribute", "ClassVersionAttribute"
-using Torvolio.PrilaZo.Configuration;  // for "CyConfigCategory"
+using Torvolio.PrilaZo; // for "CyProtectedException"
+using Torvolio.PrilaZo.Attributes; // for "AssignablePropertyAttribute", "ClassVersionAttribute"
+using Torvolio.PrilaZo.Configuration; // for "CyConfigCategory"
 using Torvolio.CyVisu.Public;
-using Torvolio.Preview;               // for "TorvolioPreview"
+using Torvolio.Preview; // for "TorvolioPreview"
 using System.Linq;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.V2D.Hatchures;
-using Torvolio.CyGUI.CyDataDialog;
-using Torvolio.CyMath.Geo2D.Delaunay;
-using Torvolio.CyMath.Geo3D.Mesh;
-using Torvolio.CyNcStruct.Reference;
 using Torvolio.CyPlugIn;
 using Torvolio.CyPlugIn.Interfaces;
 using Torvolio.CySolid;
-using Torvolio.CySolid.Geometric;
-using Torvolio.CyUndo;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {
@@ -60,7 +54,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			// A null polygon is rejected before any properties are cloned, so no half-built
 			// element is left behind.
 			if ( poly == null )
-				throw new CyUtil.BaseArgumentNullException("poly");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("poly");
 
 			// Each source property set is cloned, so later edits to the caller's list never reach
 			// this element.
@@ -318,7 +312,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			switch ( nameCase )
 			{
-				case TypeNameCase.Name:
+				case TypeNameCase.Singular:
 					return Strings.strEstate;
 			}
 			return base.GetTypeName(nameCase);

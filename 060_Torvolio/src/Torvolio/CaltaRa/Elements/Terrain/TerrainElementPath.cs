@@ -9,7 +9,7 @@ using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CySolid;
@@ -188,7 +188,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// <returns>A human readable name of the type of the element.</returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.CamelCase)
+            if (nameCase == TypeNameCase.Singular)
             {
                 return ResourceHelper.GetString("strTerrainElementPath");
             }

@@ -11,7 +11,7 @@ using Torvolio.CySolid;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.Preview;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Hatchures;
@@ -136,7 +136,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 
 		public override string GetTypeName(TypeNameCase nameCase)
 		{
-			if(nameCase == TypeNameCase.SingularText)
+			if(nameCase == TypeNameCase.Singular)
 			{
 				return ResourceHelper.GetString("strTerrainElementTerrace");
 			}

@@ -4,25 +4,16 @@ using System.Windows.Forms;
 using System.Runtime.Serialization;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.PropUtil;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Attributes.Common;
 using Torvolio.PrilaZo.Configuration;
 
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Public.Functional;
-using Torvolio.CyVisu.Public.Materials;
-using Torvolio.CyVisu.Public.Miscellaneous;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Helper;
-using Torvolio.CyMath.Triangulation;
-using Torvolio.CyMath.Triangulation.Interfaces;
-using Torvolio.CyMath.Util;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
@@ -37,20 +28,14 @@ using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Rtf;
 
-using Torvolio.CyNcStruct.Model;
 
 using Torvolio.CyCatalog;
 
-using Torvolio.CyRoof.Model.Data;
 
 using Torvolio.Preview;
 
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Plugins.Common;
-using Torvolio.Elements;
-using Torvolio.Auxiliary;
 #endregion
 
 namespace Torvolio.CaltaRa.Elements.Terrain {

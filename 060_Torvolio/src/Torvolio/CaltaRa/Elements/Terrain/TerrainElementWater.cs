@@ -7,25 +7,17 @@ using System.Runtime.Serialization;
 using System.Runtime.InteropServices;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Base;
-using Torvolio.PrilaZo.PropUtil;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Attributes.Common;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Serialisation;
 
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Public.Materials;
-using Torvolio.CyVisu.Public.Functional;
-using Torvolio.CyVisu.Public.Miscellaneous;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Helper;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Groups;
@@ -42,20 +34,10 @@ using Torvolio.CyGUI.Drawing;
 
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Plugins.Common;
-using Torvolio.CaltaRa.Plugins.CellArea;
 
-using Torvolio.CyRoof.Model.Data;
-using Torvolio.CyRoof.Plugin.Visualisation;
 
-using Torvolio.CyNcStruct.Model;
 using Torvolio.CySolid;
-using Torvolio.CyMath.Triangulation;
-using Torvolio.CyMath.Triangulation.Interfaces;
-using Torvolio.CyMath.Triangulation.Types;
 
-using Torvolio.Elements;
-using Torvolio.Auxiliary;
 #endregion
 
 namespace Torvolio.CaltaRa.Elements.Terrain {

@@ -23,12 +23,8 @@ using Torvolio.CyGUI.Controls;
 using Torvolio.CyVisu.Public;
 using Torvolio.Preview;
 
-using Torvolio.CaltaRa.App.Pages;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.ModelViewHost;
-using Torvolio.CaltaRa.UITools.Editors.Terrain;
-using Torvolio.CaltaRa.Model.BTerrain;
-using Torvolio.CaltaRa.Controls.Dialogs;
+using static Torvolio.CaltaRa.Model.BTerrain;
 //-----------------------------------------------------------------------------------------------------------------------
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

@@ -14,10 +14,9 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 
-using Torvolio.CaltaRa.App.Pages;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Model.BTerrain;
 using System.Runtime.Serialization;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {
@@ -172,7 +171,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public override string GetTypeName( TypeNameCase nameCase)
 		{
-			if( nameCase == TypeNameCase.UpperCase)
+			if( nameCase == TypeNameCase.Singular)
 				return( ResourceHelper.GetString( "strTerrainFormBank"));
 
 			return( base.GetTypeName( nameCase));

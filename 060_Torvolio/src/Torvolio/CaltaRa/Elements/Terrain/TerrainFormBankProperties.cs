@@ -5,7 +5,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialog.WFP_Material;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
@@ -66,7 +65,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			// Checked in the body, so base(source) has already run by the time a null source is
 			// rejected here.
 			if (source == null) {
-				throw new CyUtil.BaseArgumentNullException("source", "Trying to initialize a 'TerrainFormBankProperties' object using a null reference.");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("source", "Trying to initialize a 'TerrainFormBankProperties' object using a null reference.");
 			}
 
 			height = source.height;
@@ -114,7 +113,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 		public override void CopyValuesTo(CyDialogData destination) {
 
 			if (destination == null) {
-				throw new CyUtil.BaseArgumentNullException("destination");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("destination");
 			}
 			// Copying onto itself would be a no-op, so it returns before the type check and the
 			// base copy.
@@ -124,7 +123,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 			TerrainFormBankProperties dest = destination as TerrainFormBankProperties;
 			if (dest == null) {
-				throw new CyUtil.BaseArgumentException("Parameter has not type 'TerrainFormBankProperties'.", "destination");
+				throw new Torvolio.PrilaZo.BaseArgumentException("Parameter has not type 'TerrainFormBankProperties'.", "destination");
 			}
 
 			base.CopyValuesTo(destination);

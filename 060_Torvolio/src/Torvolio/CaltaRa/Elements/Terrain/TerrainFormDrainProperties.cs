@@ -12,7 +12,7 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyGUI.Base;
 using Torvolio.Preview;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.CaltaRa.Model.BTerrain;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

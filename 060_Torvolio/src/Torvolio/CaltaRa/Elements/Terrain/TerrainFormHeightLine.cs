@@ -17,7 +17,7 @@ using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Base;
 
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Model.BTerrain;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

@@ -3,23 +3,17 @@ using System.Drawing;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using System.Security.Permissions;
-using Torvolio.CaltaRa.Model.BTerrain;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Elements.BIM;
-using Torvolio.CyGUI.Collections;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Extensibility.PlugInDispatch;
-using Torvolio.CyGUI.Pages;
-using Torvolio.CyGUI.Pages.BIM;
-using Torvolio.CyGUI.Pages.BIM.basePage;
-using Torvolio.CyGUI.Pages.Controls;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

@@ -5,16 +5,12 @@ using System.Security.Permissions;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Collections;
-using Torvolio.CyGUI.Pages.BIM;
-using Torvolio.CyGUI.Pages.BIM.basePage;
-using Torvolio.CyGUI.Pages.Controls;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
-using Torvolio.CaltaRa.Model.BTerrain;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

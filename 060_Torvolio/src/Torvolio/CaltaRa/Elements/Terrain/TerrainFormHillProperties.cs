@@ -9,7 +9,6 @@ using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.GeometricTools;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Hatchures;
@@ -20,11 +19,11 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.Preview;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CaltaRa.Model.BDyn;
 using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Util;
-using Torvolio.CaltaRa.Model.BTerrain;
 using Torvolio.CyVisu.Public;
+using Util = Torvolio.PrilaZo.Serialization.Util;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

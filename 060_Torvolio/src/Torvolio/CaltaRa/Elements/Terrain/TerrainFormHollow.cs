@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Runtime.Serialization;
-using Torvolio.CaltaRa.Model.BDyn;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Util;
@@ -17,9 +16,8 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyVisu.Public;
-using Torvolio.GL;
-using Torvolio.CaltaRa.Model.BTerrain;
 using Torvolio.CyCore.Hatchures;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

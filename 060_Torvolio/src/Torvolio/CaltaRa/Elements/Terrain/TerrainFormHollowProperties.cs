@@ -5,15 +5,12 @@ using System.Windows.Forms;
 
 using UI = Infragistics.Win.UltraWinTree;
 
-using Torvolio.CaltaRa.Model.BTerrain;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Material;
-using Torvolio.CyGUI.UI;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -22,14 +19,13 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Math;
 using Torvolio.PrilaZo.Serialization;
 
-using Torvolio.CyVisu.Material;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Mesh;
 
 using Torvolio.Preview;
+using Util = Torvolio.PrilaZo.Serialization.Util;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

@@ -5,15 +5,12 @@ using System.Runtime.Serialization;
 using System.Windows.Forms;
 
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Model.BTerrain;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Material;
-using Torvolio.CyGUI.UI;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -22,17 +19,14 @@ using Torvolio.CyMath.Geo3D;
 
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.GDI;
-using Torvolio.PrilaZo.Hashing;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
 
-using Torvolio.CyVisu.Material;
-using Torvolio.CyVisu.Mesh;
 
 using Torvolio.CyVisu.Public;
 
 using C = Torvolio.CyMath.Collections;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {
@@ -153,7 +147,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     //------------------------------------------------------------------------
     public override string GetTypeName(TypeNameCase nameCase)
     {
-      if (nameCase == TypeNameCase.Undefined)
+      if (nameCase == TypeNameCase.Singular)
         return ResourceHelper.GetString("strTerrainFormPlateau");
 
       return base.GetTypeName(nameCase);

@@ -9,12 +9,11 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialogs;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo.Serialization;
-using Torvolio.CaltaRa.Model.BTerrain;
 using Torvolio.Preview;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

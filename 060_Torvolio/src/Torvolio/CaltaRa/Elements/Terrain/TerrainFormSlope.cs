@@ -5,7 +5,6 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialogs;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -14,7 +13,7 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyVisu.Public;
-using Torvolio.CaltaRa.Model.BTerrain;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {
@@ -167,7 +166,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// <returns>A name determining the type of this object.</returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.LocalizedUserName)
+            if (nameCase == TypeNameCase.Singular)
                 return ResourceHelper.GetString("strTerrainFormSlope");
             else
                 return base.GetTypeName(nameCase);

@@ -2,19 +2,16 @@ using System;
 using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Input;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.CaltaRa.Model.BWall;
-using Torvolio.CaltaRa.Model.BTerrain;
-using Torvolio.CaltaRa.Util;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Event;
 using Torvolio.Preview;
+using static Torvolio.CaltaRa.Model.BTerrain;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
 {

@@ -1,11 +1,10 @@
 using System;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Objects.WoodEditWin;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
 using Torvolio.PrilaZo;

@@ -5,14 +5,11 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.AspectException;
 using Torvolio.PrilaZo.Drawing;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CaltaRa.GroundPlan;
-using Torvolio.CaltaRa.Utilities;
 using Torvolio.CyCore.Base.Tools;
 using Torvolio.CyCore.GuiFoil;
 

@@ -1,4 +1,3 @@
-using Torvolio.CyMath.Extruder;
 
 namespace Torvolio.CaltaRa.Elements.Wall
 {

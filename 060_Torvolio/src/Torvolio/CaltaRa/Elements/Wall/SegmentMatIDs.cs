@@ -4,7 +4,6 @@ using System.Runtime.Serialization;
 using System.Runtime;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.AspectException;
 using Torvolio.CyCore;
 
 namespace Torvolio.CaltaRa.Elements.Wall

@@ -2,7 +2,6 @@ using System;
 using System.Windows.Forms;
 
 using Torvolio.PrilaZo.Drawing;
-using Torvolio.PrilaZo.AspectException;
 using Torvolio.CyGUI.Base;
 
 using Torvolio.CyCore;

@@ -8,7 +8,6 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.AspectException;
 using Torvolio.CyVisu.Public;
 
 using Torvolio.CyCore;

@@ -595,7 +595,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         {
             // The directions must be equal or opposite within Epsilon. Opposite directions are
             // accepted because two aligned walls may have been drawn towards each other.
-            if (!currentWall.Direction.NearEqual(wallIntersected.Direction, Epsilon) && !currentWall.Direction.NearEqual(wallIntersected.Direction.Inverted(), Epsilon)) return false;
+            if (!currentWall.Direction.NearEqual(wallIntersected.Direction, Util.Epsilon) && !currentWall.Direction.NearEqual(wallIntersected.Direction.Inverted(), Util.Epsilon)) return false;
 
             // Names follow the corner each segment ends at on the joint side. end1 and end2 come
             // from the cap sides (1 or 3); beginning1 and beginning2 come from the long sides (0

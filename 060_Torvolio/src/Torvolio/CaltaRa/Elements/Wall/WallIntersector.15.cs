@@ -14,7 +14,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// Jos molemmat seinät on kiinnitetty samasta päästä, 
         /// se on L-peruskiinnitys.
         /// </summary>
-        private static bool CheckWallBothEndsIntersectionSameEnd(BaseWall wall1, WallIntersector.IntersectionLocation v1, BaseWall wall2, WallIntersector.IntersectionLocation v2)
+        private static bool CheckWallBothEndsIntersectionSameEnd(BaseWall wall1, IntersectionLocation v1, BaseWall wall2, IntersectionLocation v2)
         {
             // A same-end L joint needs equal thicknesses, within NearEqual tolerance. Otherwise
             // this returns false and the caller tries its next check.
@@ -28,10 +28,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
             WallSegment leftSegment1 = null;
             switch (v1)
             {
-                case WallIntersector.IntersectionLocation.Beginning:
+                case IntersectionLocation.Beginning:
                     switch (v2)
                     {
-                        case WallIntersector.IntersectionLocation.Beginning:
+                        case IntersectionLocation.Beginning:
                             // All four tests must pass. Each wall's two corners at the joined end
                             // must lie on the other wall's long edges. In this file corners 0 and
                             // 3 belong to the beginning and corners 1 and 2 to the end. Edges 0-1
@@ -58,7 +58,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 return true;
                             }
                             break;
-                        case WallIntersector.IntersectionLocation.End:
+                        case IntersectionLocation.End:
                             if (wall1.TopViewEdgesIntersected[0].OnLineSegment(wall2.TopViewEdgesIntersected[0], wall2.TopViewEdgesIntersected[1], false, dlz) &&
                                 wall1.TopViewEdgesIntersected[3].OnLineSegment(wall2.TopViewEdgesIntersected[2], wall2.TopViewEdgesIntersected[3], false, dlz) &&
                                 wall2.TopViewEdgesIntersected[1].OnLineSegment(wall1.TopViewEdgesIntersected[0], wall1.TopViewEdgesIntersected[1], false, dlz) &&
@@ -77,15 +77,15 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 return true;
                             }
                             break;
-                        case WallIntersector.IntersectionLocation.Between:
+                        case IntersectionLocation.Between:
                         default:
                             break;
                     }
                     break;
-                case WallIntersector.IntersectionLocation.End:
+                case IntersectionLocation.End:
                     switch (v2)
                     {
-                        case WallIntersector.IntersectionLocation.Beginning:
+                        case IntersectionLocation.Beginning:
                             if (wall1.TopViewEdgesIntersected[1].OnLineSegment(wall2.TopViewEdgesIntersected[0], wall2.TopViewEdgesIntersected[1], false, dlz) &&
                                 wall1.TopViewEdgesIntersected[2].OnLineSegment(wall2.TopViewEdgesIntersected[2], wall2.TopViewEdgesIntersected[3], false, dlz) &&
                                 wall2.TopViewEdgesIntersected[0].OnLineSegment(wall1.TopViewEdgesIntersected[0], wall1.TopViewEdgesIntersected[1], false, dlz) &&
@@ -105,7 +105,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 return true;
                             }
                             break;
-                        case WallIntersector.IntersectionLocation.End:
+                        case IntersectionLocation.End:
                             if (wall1.TopViewEdgesIntersected[1].OnLineSegment(wall2.TopViewEdgesIntersected[2], wall2.TopViewEdgesIntersected[3], false, dlz) &&
                                 wall1.TopViewEdgesIntersected[2].OnLineSegment(wall2.TopViewEdgesIntersected[0], wall2.TopViewEdgesIntersected[1], false, dlz) &&
                                 wall2.TopViewEdgesIntersected[1].OnLineSegment(wall1.TopViewEdgesIntersected[2], wall1.TopViewEdgesIntersected[3], false, dlz) &&
@@ -124,7 +124,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 return true;
                             }
                             break;
-                        case WallIntersector.IntersectionLocation.Between:
+                        case IntersectionLocation.Between:
                         default:
                             break;
                     }
@@ -137,7 +137,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// end-face segments are cleared. Matches here are made with side 1 or 3, so an end face
         /// links to the other wall's side.
         /// </summary>
-        private static bool CheckWallBothEndsIntersectionDifferentEnd(BaseWall wall1, WallIntersector.IntersectionLocation v1, BaseWall wall2, WallIntersector.IntersectionLocation v2)
+        private static bool CheckWallBothEndsIntersectionDifferentEnd(BaseWall wall1, IntersectionLocation v1, BaseWall wall2, IntersectionLocation v2)
         {
             WallSegment rightSegment = null;
             WallSegment leftSegment = null;
@@ -147,10 +147,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
             WallSegment leftSegment2 = null;
             switch (v1)
             {
-                case WallIntersector.IntersectionLocation.Beginning:
+                case IntersectionLocation.Beginning:
                     switch (v2)
                     {
-                        case WallIntersector.IntersectionLocation.Beginning:
+                        case IntersectionLocation.Beginning:
                             // Corner 0 of each wall must lie on the other wall's edge 0-1. The
                             // walls then touch along their right sides only.
                             if (wall1.TopViewEdgesIntersected[0].OnLineSegment(wall2.TopViewEdgesIntersected[0], wall2.TopViewEdgesIntersected[1], false, dlz) &&
@@ -165,7 +165,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 return true;
                             }
                             break;
-                        case WallIntersector.IntersectionLocation.End:
+                        case IntersectionLocation.End:
                             // Wall2 is joined at its end, so its corner 2 and edge 2-3 are the
                             // ones tested against wall1's beginning corner.
                             if (wall1.TopViewEdgesIntersected[0].OnLineSegment(wall2.TopViewEdgesIntersected[2], wall2.TopViewEdgesIntersected[3], false, dlz) &&
@@ -180,15 +180,15 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 return true;
                             }
                             break;
-                        case WallIntersector.IntersectionLocation.Between:
+                        case IntersectionLocation.Between:
                         default:
                             break;
                     }
                     break;
-                case WallIntersector.IntersectionLocation.End:
+                case IntersectionLocation.End:
                     // Both v2 values are tested with plain ifs rather than a switch. Between falls
                     // through both tests to the final false.
-                    if (v2 == WallIntersector.IntersectionLocation.Beginning)
+                    if (v2 == IntersectionLocation.Beginning)
                     {
                         if (wall1.TopViewEdgesIntersected[2].OnLineSegment(wall2.TopViewEdgesIntersected[0], wall2.TopViewEdgesIntersected[1], false, dlz) &&
                              wall2.TopViewEdgesIntersected[0].OnLineSegment(wall1.TopViewEdgesIntersected[2], wall1.TopViewEdgesIntersected[3], false, dlz))
@@ -202,7 +202,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             return true;
                         }
                     }
-                    if (v2 == WallIntersector.IntersectionLocation.End)
+                    if (v2 == IntersectionLocation.End)
                     {
                         if (wall1.TopViewEdgesIntersected[2].OnLineSegment(wall2.TopViewEdgesIntersected[2], wall2.TopViewEdgesIntersected[3], false, dlz) &&
                              wall2.TopViewEdgesIntersected[2].OnLineSegment(wall1.TopViewEdgesIntersected[2], wall1.TopViewEdgesIntersected[3], false, dlz))
@@ -221,9 +221,715 @@ namespace Torvolio.CaltaRa.Elements.Wall
             return false;
         }
         /// <summary>
+        /// This is the stricter form of the single-corner matching. Both end corners must match, each within
+        /// tolerance dlz, because the pair is joined with AND. Only the crosswise pairing counts,
+        /// for example corner 1 with other corner 0 and corner 2 with other corner 3. The branch
+        /// structure, the sides cleared and the edge pairings mirror the single-corner joint. The difference is that
+        /// each pair is passed straight to addWallSegmentMatch without a line intersection, so no Hit check gates any
+        /// change.
+        /// </summary>
+        private static bool CheckWallEndsOverlapping(BaseWall wall, IntersectionLocation wallLocation, BaseWall otherWall, IntersectionLocation otherLocation)
+        {
+            if (wallLocation != IntersectionLocation.Beginning)
+            {
+                if (wallLocation == IntersectionLocation.End)
+                {
+                    if (otherLocation == IntersectionLocation.Beginning)
+                    {
+                        // With the AND, a single shared corner does not qualify here; that case is
+                        // left to the other methods.
+                        if (wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz) && wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz))
+                        {
+                            wall.WallSides[1].Segments.Clear();
+                            otherWall.WallSides[3].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                            // The argument order mirrors the calls in the single-corner matching branch; keep
+                            // it the same when editing either method.
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2);
+                            return true;
+                        }
+                    }
+                    else if (otherLocation == IntersectionLocation.End && wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz) && wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz))
+                    {
+                        wall.WallSides[1].Segments.Clear();
+                        otherWall.WallSides[1].Segments.Clear();
+                        WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                        WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                        WallIntersector.addWallSegmentMatch(wallSegment, otherSegment);
+                        WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                        WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                        WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2);
+                        return true;
+                    }
+                }
+            }
+            else if (otherLocation == IntersectionLocation.Beginning)
+            {
+                if (wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz))
+                {
+                    wall.WallSides[3].Segments.Clear();
+                    otherWall.WallSides[3].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment, wallSegment);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2);
+                    return true;
+                }
+            }
+            else if (otherLocation == IntersectionLocation.End && wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz))
+            {
+                wall.WallSides[3].Segments.Clear();
+                otherWall.WallSides[1].Segments.Clear();
+                WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, true);
+                WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                WallIntersector.addWallSegmentMatch(otherSegment, wallSegment);
+                WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, false);
+                WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2);
+                return true;
+            }
+            return false;
+        }
+
+        /// <summary>
+        /// The checks run in order and the first match wins. The single-corner tests (NearEqual
+        /// alone) come before the combined tests that also require a corner to lie on the facing
+        /// edge. So when two corners coincide, the single-corner branch handles the joint even if a
+        /// combined test would also match. Reordering the checks changes which branch runs. All
+        /// comparisons use tolerance dlz.
+        /// </summary>
+        private static bool CheckAtWallEndCornerToCorner(BaseWall wall, IntersectionLocation wallLocation, BaseWall otherWall, IntersectionLocation otherLocation)
+        {
+            if (wallLocation != IntersectionLocation.Beginning)
+            {
+                if (wallLocation == IntersectionLocation.End)
+                {
+                    if (otherLocation == IntersectionLocation.Beginning)
+                    {
+                        // When only one corner coincides, no side is cleared. Both walls keep
+                        // their end sides, and the segments are cut at a given endpoint (p1 or p2)
+                        // rather than at a computed intersection.
+                        if (wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz))
+                        {
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                            // The cut point is an existing endpoint, so no parallel-line case can
+                            // stop the trim.
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz))
+                        {
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, otherSegment.p1);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, wallSegment2.p1);
+                            return true;
+                        }
+                        // Here one corner is shared and this wall's other end corner lies on the
+                        // other wall's end edge. This wall's end side is therefore covered and
+                        // gets cleared, while the other wall keeps its side.
+                        if (wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz) && wall.TopViewEdgesIntersected[2].OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                        {
+                            wall.WallSides[1].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, wallSegment2.p1);
+                            return true;
+                        }
+                        // This is the reverse of the case above. The other wall's far corner lies
+                        // on this wall's end edge, so only the other wall's side is cleared.
+                        if (wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[3].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                        {
+                            otherWall.WallSides[3].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                        // The same two cases as above, but now the shared corner is this wall's
+                        // corner 2 and the other wall's corner 3.
+                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && wall.TopViewEdgesIntersected[1].OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                        {
+                            wall.WallSides[1].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[0].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                        {
+                            otherWall.WallSides[3].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, otherSegment.p1);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                    }
+                    else if (otherLocation == IntersectionLocation.End)
+                    {
+                        // End meets End: the walls run in opposite directions, so the shared
+                        // corner has the same index on both walls (1 with 1, 2 with 2).
+                        if (wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz))
+                        {
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz))
+                        {
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                        // The other wall's End edge runs from corner 1 to corner 2; the
+                        // containment tests use that span.
+                        if (wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz) && wall.TopViewEdgesIntersected[2].OnLineSegment(otherWall.TopViewEdgesIntersected[1], otherWall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                        {
+                            wall.WallSides[1].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, wallSegment2.p1);
+                            return true;
+                        }
+                        if (wall.TopViewEdgesIntersected[1].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[1].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                        {
+                            otherWall.WallSides[1].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && wall.TopViewEdgesIntersected[1].OnLineSegment(otherWall.TopViewEdgesIntersected[1], otherWall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                        {
+                            wall.WallSides[1].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, false);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, true);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                        if (wall.TopViewEdgesIntersected[2].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[0].OnLineSegment(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                        {
+                            otherWall.WallSides[1].Segments.Clear();
+                            WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 1, true);
+                            WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                            WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, otherSegment.p1);
+                            WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, false);
+                            WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                            WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                            return true;
+                        }
+                    }
+                }
+            }
+            else if (otherLocation == IntersectionLocation.Beginning)
+            {
+                // Beginning meets Beginning: the shared corner has the same index on both walls,
+                // and each wall's Beginning edge runs from corner 0 to corner 3.
+                if (wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz))
+                {
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                    WallIntersector.addWallSegmentMatch(otherSegment, wallSegment, otherSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2, wallSegment2.p2);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz))
+                {
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                    return true;
+                }
+                // From here the shared corner is crosswise (0 with 3). The side that gets cleared
+                // belongs to the wall whose far corner lies on the other wall's edge.
+                if (wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && wall.TopViewEdgesIntersected[3].OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                {
+                    wall.WallSides[3].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment, wallSegment, otherSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2, wallSegment2.p2);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[0].OnLineSegment(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                {
+                    otherWall.WallSides[3].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment, wallSegment, otherSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2, otherSegment2.p1);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz) && wall.TopViewEdgesIntersected[0].OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                {
+                    wall.WallSides[3].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 3, true);
+                    WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, wallSegment2.p1);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[0], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[3].OnLineSegment(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                {
+                    otherWall.WallSides[3].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                    return true;
+                }
+            }
+            else if (otherLocation == IntersectionLocation.End)
+            {
+                // Beginning meets End: the walls run in the same direction, so the shared corner
+                // is crosswise (0 with 2, 3 with 1).
+                if (wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz))
+                {
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                    WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz))
+                {
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment, wallSegment, otherSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2, wallSegment2.p2);
+                    return true;
+                }
+                // The other wall's End edge runs from corner 1 to corner 2. Its Side 1 is the side
+                // cleared when this wall's edge contains the other wall's far corner.
+                if (wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && wall.TopViewEdgesIntersected[3].OnLineSegment(otherWall.TopViewEdgesIntersected[1], otherWall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                {
+                    wall.WallSides[3].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment, wallSegment, otherSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2, wallSegment2.p2);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[0].NearEqual(otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[2].OnLineSegment(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                {
+                    otherWall.WallSides[1].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, false);
+                    WallIntersector.addWallSegmentMatch(otherSegment, wallSegment, otherSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment2, otherSegment2, otherSegment2.p1);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz) && wall.TopViewEdgesIntersected[0].OnLineSegment(otherWall.TopViewEdgesIntersected[1], otherWall.TopViewEdgesIntersected[2], false, WallIntersector.dlz))
+                {
+                    wall.WallSides[3].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 2, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 0, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 1, true);
+                    WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, wallSegment2.p1);
+                    return true;
+                }
+                if (wall.TopViewEdgesIntersected[3].NearEqual(otherWall.TopViewEdgesIntersected[2], WallIntersector.dlz) && otherWall.TopViewEdgesIntersected[1].OnLineSegment(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[3], false, WallIntersector.dlz))
+                {
+                    otherWall.WallSides[1].Segments.Clear();
+                    WallSegment wallSegment = WallIntersector.getMatchingSegment(wall, 2, false);
+                    WallSegment otherSegment = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallIntersector.addWallSegmentMatch(wallSegment, otherSegment, wallSegment.p2);
+                    WallSegment wallSegment2 = WallIntersector.getMatchingSegment(wall, 3, true);
+                    WallSegment otherSegment2 = WallIntersector.getMatchingSegment(otherWall, 0, true);
+                    WallIntersector.addWallSegmentMatch(otherSegment2, wallSegment2, otherSegment2.p2);
+                    return true;
+                }
+            }
+            // Reached when no pattern matches, including when neither location is Beginning or
+            // End. Nothing is modified on this path.
+            return false;
+        }
+
+        /// <summary>
+        /// Joins two parallel walls whose end edges touch. In each case a corner of L must lie on
+        /// U's end edge, and a corner of U must in turn lie on L's end edge.
+        /// </summary>
+        private static bool CheckAtWallEndRightSideToCorner(BaseWall L, IntersectionLocation F, BaseWall U, IntersectionLocation P)
+        {
+            WallSegment LS1 = null;
+            WallSegment LS2 = null;
+            WallSegment LE1 = null;
+            WallSegment LE2 = null;
+            WallSegment RS1 = null;
+            WallSegment RS2 = null;
+            WallSegment RE1 = null;
+            WallSegment RE2 = null;
+
+            switch (F)
+            {
+                case IntersectionLocation.Beginning:
+                    switch (P)
+                    {
+                        case IntersectionLocation.Beginning:
+                            // The two tests cover the two ways the ends can line up: L's corner 0
+                            // meets U's end edge, or L's corner 3 does. The first test that passes
+                            // decides which side segments get linked.
+                            if (L.TopViewEdgesIntersected[0].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                U.TopViewEdgesIntersected[3], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[0].OnLineSegment(L.TopViewEdgesIntersected[0],
+                                    L.TopViewEdgesIntersected[3], false, dlz))
+                                {
+                                    // Each U call links two segments in order, and swapping the
+                                    // arguments would reverse the direction of the outline. Both
+                                    // links are needed to close the outline around the joint.
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, true);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(RE2, LS1);
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, true);
+                                    WallIntersector.addWallSegmentMatch(LE2, RS1);
+                                    return true;
+                                }
+                            }
+                            if (L.TopViewEdgesIntersected[3].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                U.TopViewEdgesIntersected[3], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[3].OnLineSegment(L.TopViewEdgesIntersected[0],
+                                    L.TopViewEdgesIntersected[3], false, dlz))
+                                {
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, false);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(LE1, RE2);
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, false);
+                                    WallIntersector.addWallSegmentMatch(RE1, LE2);
+                                    return true;
+                                }
+                            }
+                            break;
+                        case IntersectionLocation.End:
+                            if (L.TopViewEdgesIntersected[0].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                U.TopViewEdgesIntersected[2], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[2].OnLineSegment(L.TopViewEdgesIntersected[0],
+                                    L.TopViewEdgesIntersected[3], false, dlz))
+                                {
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, true);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    WallIntersector.addWallSegmentMatch(RS2, LS1);
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, true);
+                                    WallIntersector.addWallSegmentMatch(LE2, RE1);
+                                    return true;
+                                }
+                            }
+                            if (L.TopViewEdgesIntersected[3].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                U.TopViewEdgesIntersected[2], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[1].OnLineSegment(L.TopViewEdgesIntersected[0],
+                                    L.TopViewEdgesIntersected[3], false, dlz))
+                                {
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, false);
+                                    WallIntersector.addWallSegmentMatch(RS1, LE2);
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, false);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    WallIntersector.addWallSegmentMatch(LE1, RS2);
+                                    return true;
+                                }
+                            }
+                            break;
+                    }
+                    break;
+                case IntersectionLocation.End:
+                    switch (P)
+                    {
+                        case IntersectionLocation.Beginning:
+                            if (L.TopViewEdgesIntersected[1].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                U.TopViewEdgesIntersected[3], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[3].OnLineSegment(L.TopViewEdgesIntersected[1],
+                                    L.TopViewEdgesIntersected[2], false, dlz))
+                                {
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, false);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(LS1, RE2);
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, false);
+                                    WallIntersector.addWallSegmentMatch(RE1, LS2);
+                                    return true;
+                                }
+                            }
+                            if (L.TopViewEdgesIntersected[2].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                U.TopViewEdgesIntersected[3], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[0].OnLineSegment(L.TopViewEdgesIntersected[1],
+                                    L.TopViewEdgesIntersected[2], false, dlz))
+                                {
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, true);
+                                    WallIntersector.addWallSegmentMatch(LS2, RS1);
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, true);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(RE2, LE1);
+                                    return true;
+                                }
+                            }
+                            break;
+                        case IntersectionLocation.End:
+                            if (L.TopViewEdgesIntersected[1].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                U.TopViewEdgesIntersected[2], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[1].OnLineSegment(L.TopViewEdgesIntersected[1],
+                                    L.TopViewEdgesIntersected[2], false, dlz))
+                                {
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, false);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    WallIntersector.addWallSegmentMatch(LS1, RS2);
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, false);
+                                    WallIntersector.addWallSegmentMatch(RS1, LS2);
+                                    return true;
+                                }
+                            }
+                            if (L.TopViewEdgesIntersected[2].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                U.TopViewEdgesIntersected[2], false, dlz))
+                            {
+                                if (U.TopViewEdgesIntersected[2].OnLineSegment(L.TopViewEdgesIntersected[1],
+                                    L.TopViewEdgesIntersected[2], false, dlz))
+                                {
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, true);
+                                    WallIntersector.addWallSegmentMatch(LS2, RE1);
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, true);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    WallIntersector.addWallSegmentMatch(RS2, LE1);
+                                    return true;
+                                }
+                            }
+                            break;
+                    }
+                    break;
+            }
+            // Reaching this point means none of the configurations matched, so HL goes on to the
+            // next test.
+            return false;
+        }
+
+        /// <summary>
+        /// Joins parallel walls that partly overlap. Exactly one end corner of L lies inside U's
+        /// outline; if both lie inside, or neither does, this test does not apply.
+        /// </summary>
+        private static bool CheckWallBothEndsAlignment(BaseWall L, IntersectionLocation F, BaseWall U, IntersectionLocation P)
+        {
+            WallSegment LS1 = null;
+            WallSegment LS2 = null;
+            WallSegment LE1 = null;
+            WallSegment LE2 = null;
+            WallSegment RS1 = null;
+            WallSegment RS2 = null;
+            WallSegment RE1 = null;
+            WallSegment RE2 = null;
+            //
+            switch (F)
+            {
+                case IntersectionLocation.Beginning:
+                    switch (P)
+                    {
+                        case IntersectionLocation.Beginning:
+                            // Which of L's two end corners is inside decides which side of each
+                            // wall gets linked. The two cases mirror each other.
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[0], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[3], false, false))
+                                {
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, true);
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, true);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(RE2, LS1);
+                                    WallIntersector.addWallSegmentMatch(LE2, RS1);
+                                    return true;
+                                }
+                            }
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[3], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[0], false, false))
+                                {
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, false);
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, false);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(LE1, RE2);
+                                    WallIntersector.addWallSegmentMatch(RE1, LE2);
+                                    return true;
+                                }
+                            }
+
+                            break;
+                        case IntersectionLocation.End:
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[0], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[3], false, false))
+                                {
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, true);
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, true);
+                                    WallIntersector.addWallSegmentMatch(RS2, LS1);
+                                    WallIntersector.addWallSegmentMatch(LE2, RE1);
+                                    return true;
+                                }
+                            }
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[3], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[0], false, false))
+                                {
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, false);
+                                    LE2 = WallIntersector.getMatchingSegment(L, 3, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, false);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    WallIntersector.addWallSegmentMatch(LE1, RS2);
+                                    WallIntersector.addWallSegmentMatch(RS1, LE2);
+                                    return true;
+                                }
+                            }
+
+                            break;
+                    }
+                    break;
+                case IntersectionLocation.End:
+                    switch (P)
+                    {
+                        case IntersectionLocation.Beginning:
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[1], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[2], false, false))
+                                {
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, false);
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, false);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(LS1, RE2);
+                                    WallIntersector.addWallSegmentMatch(RE1, LS2);
+                                    return true;
+                                }
+                            }
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[2], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[1], false, false))
+                                {
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, true);
+                                    RE2 = WallIntersector.getMatchingSegment(U, 3, true);
+                                    WallIntersector.addWallSegmentMatch(LS2, RS1);
+                                    WallIntersector.addWallSegmentMatch(RE2, LE1);
+                                    return true;
+                                }
+                            }
+
+                            break;
+                        case IntersectionLocation.End:
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[1], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[2], false, false))
+                                {
+                                    LS1 = WallIntersector.getMatchingSegment(L, 0, false);
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    RS1 = WallIntersector.getMatchingSegment(U, 0, false);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    WallIntersector.addWallSegmentMatch(LS1, RS2);
+                                    WallIntersector.addWallSegmentMatch(RS1, LS2);
+                                    return true;
+                                }
+                            }
+                            if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[2], false, false))
+                            {
+                                if (!U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[1], false, false))
+                                {
+                                    LS2 = WallIntersector.getMatchingSegment(L, 1, true);
+                                    LE1 = WallIntersector.getMatchingSegment(L, 2, true);
+                                    RS2 = WallIntersector.getMatchingSegment(U, 1, true);
+                                    RE1 = WallIntersector.getMatchingSegment(U, 2, true);
+                                    WallIntersector.addWallSegmentMatch(LS2, RE1);
+                                    WallIntersector.addWallSegmentMatch(RS2, LE1);
+                                    return true;
+                                }
+                            }
+
+                            break;
+                    }
+                    break;
+            }
+
+            return false;
+        }
+
+        /// <summary>
         /// Parallel wall ends connecting
         /// </summary>
-        private static bool CheckAtSameCenterVertex(BaseWall wall1, WallIntersector.IntersectionLocation v1, BaseWall wall2, WallIntersector.IntersectionLocation v2)
+        private static bool CheckAtSameCenterVertex(BaseWall wall1, IntersectionLocation v1, BaseWall wall2, IntersectionLocation v2)
         {
             // This handles only parallel or antiparallel walls. Angled pairs are left to
             // CheckAtSameCenterVertexAngled.
@@ -293,7 +999,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// <summary>
         /// Non parallel wall ends connecting
         /// </summary>
-        private static bool CheckAtSameCenterVertexAngled(BaseWall wall1, WallIntersector.IntersectionLocation v1, BaseWall wall2, WallIntersector.IntersectionLocation v2)
+        private static bool CheckAtSameCenterVertexAngled(BaseWall wall1, IntersectionLocation v1, BaseWall wall2, IntersectionLocation v2)
         {
             // This is the mirror of the parallel guard in CheckAtSameCenterVertex. Parallel pairs
             // return false here.
@@ -302,7 +1008,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 return false;
             }
             // If either wall is joined mid-length, the centre-line merge decides the result.
-            if (v1 == WallIntersector.IntersectionLocation.Between || v2 == WallIntersector.IntersectionLocation.Between)
+            if (v1 == IntersectionLocation.Between || v2 == IntersectionLocation.Between)
             {
                 return WallIntersector.CheckMergeCenterLine(wall1, v1, wall2, v2);
             }
@@ -317,7 +1023,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// <summary>
         /// Not checked if wall is connected from both ends.
         /// </summary>
-        private static bool CheckAtSameCenterPointAndConnection(BaseWall wall1, WallIntersector.IntersectionLocation v1, BaseWall wall2, WallIntersector.IntersectionLocation v2)
+        private static bool CheckAtSameCenterPointAndConnection(BaseWall wall1, IntersectionLocation v1, BaseWall wall2, IntersectionLocation v2)
         {
             // This list is filled but not read anywhere in this method.
             Poly2List poly2List = new Poly2List();
@@ -325,12 +1031,12 @@ namespace Torvolio.CaltaRa.Elements.Wall
             poly2List.Add(wall2.TopViewEdgesIntersected);
             
             // only if both connect in mid cases.
-            if (v1 == WallIntersector.IntersectionLocation.Between && v2 == WallIntersector.IntersectionLocation.Between)
+            if (v1 == IntersectionLocation.Between && v2 == IntersectionLocation.Between)
             {
                 return WallIntersector.CheckMergeCenterLine(wall1, v1, wall2, v2);
             }
             //If either wall connects in only end
-            if (v1 != WallIntersector.IntersectionLocation.Between && v2 == WallIntersector.IntersectionLocation.Between)
+            if (v1 != IntersectionLocation.Between && v2 == IntersectionLocation.Between)
             {
                 // The end-to-mid join is tried only if wall1 has no other wall recorded at the
                 // same end. If another wall is there, control goes on to the room-divider and
@@ -359,7 +1065,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			}
             // This mirrors the block above with the walls swapped, for wall1 mid-length and wall2
             // joined at an end.
-            if (v2 != WallIntersector.IntersectionLocation.Between && v1 == WallIntersector.IntersectionLocation.Between)
+            if (v2 != IntersectionLocation.Between && v1 == IntersectionLocation.Between)
             {
                 bool hasConnection = true;
 
@@ -405,7 +1111,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// <summary>
         /// Not checked if wall is connected from both ends.
         /// </summary>
-        private static bool CheckAtSameCenterPointAndLength(BaseWall wall1, WallIntersector.IntersectionLocation v1, BaseWall wall2, WallIntersector.IntersectionLocation v2)
+        private static bool CheckAtSameCenterPointAndLength(BaseWall wall1, IntersectionLocation v1, BaseWall wall2, IntersectionLocation v2)
         {
             // Free ends are tried first. Only if they do not apply is the connection-aware path
             // used.
@@ -743,13 +1449,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// <summary>
         /// Wall end connecting to the middle of a room dividing wall.
         /// </summary>
-        private static bool CheckEndToDivideRoomWall(BaseWall wall1, WallIntersector.IntersectionLocation v1, BaseWall wall2, WallIntersector.IntersectionLocation v2)
+        private static bool CheckEndToDivideRoomWall(BaseWall wall1, IntersectionLocation v1, BaseWall wall2, IntersectionLocation v2)
         {
-            if (v2 != WallIntersector.IntersectionLocation.Between)
+            if (v2 != IntersectionLocation.Between)
             {
                 return false;
             }
-            if (v1 == WallIntersector.IntersectionLocation.Between)
+            if (v1 == IntersectionLocation.Between)
             {
                 return false;
             }
@@ -769,7 +1475,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             Vector2 point2 = new Vector2();
             switch (v1)
             {
-                case WallIntersector.IntersectionLocation.Beginning:
+                case IntersectionLocation.Beginning:
                     // The far end of wall1 is p2 when it is joined at its beginning. The side of
                     // wall2's centre line it lies on decides which long side of wall2 the end
                     // meets. Left means side 2 and right means side 0.
@@ -832,7 +1538,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                         }
                     }
                     break;
-                case WallIntersector.IntersectionLocation.End:
+                case IntersectionLocation.End:
                     // When wall1 is joined at its end, its far end is p1. The edge roles swap, so
                     // side 2 pairs with the first matches.
                     if (centerLine2.OnLeftSide(centerLine1.p1))

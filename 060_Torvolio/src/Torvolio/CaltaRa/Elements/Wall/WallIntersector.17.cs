@@ -3,19 +3,16 @@ namespace Torvolio.CaltaRa.Elements.Wall
 	using System;
 	using System.Linq;
 	
-	using CyAEC;
-	using CyAEC.Collections;
-	using CyAEC.Elements.Column;
-	using CyAEC.Elements.Slab;
-	using CyAEC.Elements.Tool;
+	using Torvolio.CaltaRa;
+	using Torvolio.CaltaRa.Collections;
 	
-	using CyUtil;
-	using CyMath;
-	using CyMath.Geo2D;
-	using CyCore;
-	using CyCore.Collections;
-	using CyCore.Layers;
-	using CyCore.Styles;
+	using Torvolio.PrilaZo;
+	using Torvolio.CyMath;
+	using Torvolio.CyMath.Geo2D;
+	using Torvolio.CyCore;
+	using Torvolio.CyCore.Collections;
+	using Torvolio.CyCore.Layers;
+	using Torvolio.CyCore.Styles;
 	
 	public sealed partial class WallIntersector {
 		

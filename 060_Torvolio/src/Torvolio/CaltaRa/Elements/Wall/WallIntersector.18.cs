@@ -9,12 +9,22 @@ using Torvolio.CyCore.Drawing.Aec;
 using Torvolio.CyCore.Data;
 using Torvolio.CyCore.Data.Database;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Elements.Roofs;
 
 namespace Torvolio.CaltaRa.Elements.Wall
 {
     public sealed partial class WallIntersector
     {
+        /// <summary>
+        /// Indexes of the four wall sides: Bottom (side 0) and Top (side 2) are the long sides,
+        /// Right (side 1) is the end cap and Left (side 3) the cap at the beginning.
+        /// </summary>
+        private enum tagWallLocation
+        {
+            Bottom = 0,
+            Right = 1,
+            Top = 2,
+            Left = 3
+        }
 
         #region Private Methods
 
@@ -926,6 +936,16 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// True only when each wall names the other as its fixed joint at either end. A one-sided
         /// fix does not count.
         /// </summary>
+        /// <summary>
+        /// True when either wall has fixed one of its ends to the other (one side is enough, unlike
+        /// AreMutuallyFixed).
+        /// </summary>
+        private static bool WallHasFixedIntersection(BaseWall wall, BaseWall other)
+        {
+            return wall.FixedIntersectedWallBeginning == other || wall.FixedIntersectedWallEnd == other
+                || other.FixedIntersectedWallBeginning == wall || other.FixedIntersectedWallEnd == wall;
+        }
+
         private static bool AreMutuallyFixed(BaseWall wall, BaseWall other)
         {
             bool wallFixed = false, otherFixed = false;

@@ -8,25 +8,15 @@ using Torvolio.CyCore.Keeper;
 using Torvolio.CyCore.Properties;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Converters;
-using Torvolio.CyMath.Visitors;
 using Torvolio.PrilaZo;
-using Torvolio.CyVisu.Visitors;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Beam;
-using Torvolio.CaltaRa.Elements.Door;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Elements.Slab;
 using Torvolio.CaltaRa.Elements.Stair;
-using Torvolio.CaltaRa.Elements.Text;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyRoof;
-using Torvolio.CaltaRa.Visitors;
-using Torvolio.CaltaRa.Visitors.Roofs;
 using System.Collections;
-using Torvolio.CaltaRa.Commands.SlabCommands.DrawSlab;
 
 namespace Torvolio.CaltaRa.Elements.Wall
 {

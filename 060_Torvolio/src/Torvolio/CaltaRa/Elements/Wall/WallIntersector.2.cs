@@ -108,6 +108,44 @@ namespace Torvolio.CaltaRa.Elements.Wall
         }
 
         /// <summary>
+        /// Moves the end of first and the start of second onto point (values are copied, the
+        /// point objects stay the segments' own) and links first to second. Nothing changes if
+        /// either segment is null.
+        /// </summary>
+        private static void SetNextPrev(WallSegment first, WallSegment second, Vector2 point)
+        {
+            if (first == null || second == null) return;
+
+            first.p2.CopyValuesFrom(point);
+            second.p1.CopyValuesFrom(point);
+            WallIntersector.DoubleLinkWallSegments(first, second);
+        }
+
+        // The joint cases call the segment helpers under these names as well.
+        private static double dlz { get { return INTERSECT_TOLERANCE; } }
+        private static WallSegment dml(BaseWall wall, int side, bool begin) { return GetFirstWallSegment(wall, side, begin); }
+        private static WallSegment GetWallSide(BaseWall wall, int side, bool isBegin) { return GetFirstWallSegment(wall, side, isBegin); }
+        private static WallSegment GetSegment(BaseWall wall, int side, bool begin = true) { return GetFirstWallSegment(wall, side, begin); }
+        private static WallSegment dmm(BaseWall wall, int side, bool begin) { return GetNextWallSegment(wall, side, begin); }
+        private static WallSegment GetWallSegment(BaseWall wall, int side, bool begin) { return GetNextWallSegment(wall, side, begin); }
+        private static WallSegment getSideSegment(BaseWall wall, int side, bool begin) { return GetNextWallSegment(wall, side, begin); }
+        private static WallSegment GetSegmentAtBeginning(BaseWall wall, int side, bool begin) { return GetNextWallSegment(wall, side, begin); }
+        private static WallSegment getMatchingSegment(BaseWall wall, int side, bool begin) { return GetNextWallSegment(wall, side, begin); }
+        private static bool WallHasSideSegments(BaseWall wall, int side) { return HasWallSegments(wall, side); }
+        private static void AddWallToList(BaseWall wall, BaseObjectCollList collList) { AddWallToBaseObjectCollList(wall, collList); }
+        private static void dme(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void dmp(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void dmp(WallSegment seg1, WallSegment seg2, Vector2 point) { SetNextPrev(seg1, seg2, point); }
+        private static void Connect(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void Join(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void ConnectWallSegments(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void WallSegmentPrevNext(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void ConnectTwoSegments(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void linkSegments(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void addWallSegmentMatch(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
+        private static void addWallSegmentMatch(WallSegment seg1, WallSegment seg2, Vector2 point) { SetNextPrev(seg1, seg2, point); }
+
+        /// <summary>
         /// Finds the segment that continues seg at one end: with checkP1 true a candidate must
         /// start where seg ends, otherwise it must end where seg starts. Returns null when nothing
         /// touches.

@@ -144,12 +144,12 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             // poly2 corners 0 and 3 close one end of poly2. That end lying inside or on poly1,
             // together with a real crossing, counts as a hit.
-            if (poly1.IsPointInside(poly2[0], exceptOnBorder: false, exceptOnVertex: false) && poly1.IsPointInside(poly2[3], exceptOnBorder: false, exceptOnVertex: false) && boolCIHongBao)
+            if (poly1.IsPointInside(poly2[0], true, true) && poly1.IsPointInside(poly2[3], true, true) && boolCIHongBao)
             {
                 return true;
             }
 
-            if (poly1.IsPointInside(poly2[1], exceptOnBorder: false, exceptOnVertex: false) && poly1.IsPointInside(poly2[2], exceptOnBorder: false, exceptOnVertex: false) && boolCIHongBao)
+            if (poly1.IsPointInside(poly2[1], true, true) && poly1.IsPointInside(poly2[2], true, true) && boolCIHongBao)
             {
                 return true;
             }
@@ -339,13 +339,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
         private static bool DLJFhittest(Poly2 poly, Poly2 baseRoomPoly)
         {
             // 碰撞修整
-            if (baseRoomPoly.IsPointInside(poly[0], exceptOnBorder: false, exceptOnVertex: false) &&
-                baseRoomPoly.IsPointInside(poly[1], exceptOnBorder: false, exceptOnVertex: false))
+            if (baseRoomPoly.IsPointInside(poly[0], true, true) &&
+                baseRoomPoly.IsPointInside(poly[1], true, true))
             {
                 // Wall corners 0 and 1 lie in the room, border included, but corner 2 or 3 does
                 // not, so the wall runs out through the room boundary.
-                if (!(baseRoomPoly.IsPointInside(poly[2], exceptOnBorder: false, exceptOnVertex: false)) ||
-                    !(baseRoomPoly.IsPointInside(poly[3], exceptOnBorder: false, exceptOnVertex: false)))
+                if (!(baseRoomPoly.IsPointInside(poly[2], true, true)) ||
+                    !(baseRoomPoly.IsPointInside(poly[3], true, true)))
                 {
                     return true;
                 }
@@ -353,12 +353,12 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             // The wall's side 0-1 coincides with room edge 1-2 or 3-0 in reverse, and its far
             // corners are strictly inside. The wall lies along the room's boundary on the inside.
-            if (poly[0].NearEqual(baseRoomPoly[1]) && poly[1].NearEqual(baseRoomPoly[2]) && baseRoomPoly.IsPointInside(poly[2], exceptOnBorder: true, exceptOnVertex: true) && baseRoomPoly.IsPointInside(poly[3], exceptOnBorder: true, exceptOnVertex: true))
+            if (poly[0].NearEqual(baseRoomPoly[1]) && poly[1].NearEqual(baseRoomPoly[2]) && baseRoomPoly.IsPointInside(poly[2], false, false) && baseRoomPoly.IsPointInside(poly[3], false, false))
             {
                 return true;
             }
 
-            if (poly[0].NearEqual(baseRoomPoly[3]) && poly[1].NearEqual(baseRoomPoly[0]) && baseRoomPoly.IsPointInside(poly[2], exceptOnBorder: true, exceptOnVertex: true) && baseRoomPoly.IsPointInside(poly[3], exceptOnBorder: true, exceptOnVertex: true))
+            if (poly[0].NearEqual(baseRoomPoly[3]) && poly[1].NearEqual(baseRoomPoly[0]) && baseRoomPoly.IsPointInside(poly[2], false, false) && baseRoomPoly.IsPointInside(poly[3], false, false))
             {
                 return true;
             }
@@ -366,24 +366,24 @@ namespace Torvolio.CaltaRa.Elements.Wall
             // The far side 2-3 coincides with a room edge while the near corners are outside. The
             // second containment call uses the method's default flags, so its border handling may
             // differ from the first.
-            if (poly[2].NearEqual(baseRoomPoly[2]) && poly[3].NearEqual(baseRoomPoly[1]) && !baseRoomPoly.IsPointInside(poly[0], exceptOnBorder: true, exceptOnVertex: true) && !baseRoomPoly.IsPointInside(poly[1]))
+            if (poly[2].NearEqual(baseRoomPoly[2]) && poly[3].NearEqual(baseRoomPoly[1]) && !baseRoomPoly.IsPointInside(poly[0], false, false) && !baseRoomPoly.IsPointInside(poly[1]))
             {
                 return true;
             }
 
-            if (poly[2].NearEqual(baseRoomPoly[0]) && poly[3].NearEqual(baseRoomPoly[3]) && !baseRoomPoly.IsPointInside(poly[0], exceptOnBorder: true, exceptOnVertex: true) && !baseRoomPoly.IsPointInside(poly[1]))
+            if (poly[2].NearEqual(baseRoomPoly[0]) && poly[3].NearEqual(baseRoomPoly[3]) && !baseRoomPoly.IsPointInside(poly[0], false, false) && !baseRoomPoly.IsPointInside(poly[1]))
             {
                 return true;
             }
 
             // A strictly interior corner 1 or 2 ends the test with no collision, before the corner
             // 0 or 3 rule below can report a hit.
-            if (baseRoomPoly.IsPointInside(poly[1], exceptOnBorder: true, exceptOnVertex: true) || baseRoomPoly.IsPointInside(poly[2], exceptOnBorder: true, exceptOnVertex: true))
+            if (baseRoomPoly.IsPointInside(poly[1], false, false) || baseRoomPoly.IsPointInside(poly[2], false, false))
             {
                 return false;
             }
 
-            if (baseRoomPoly.IsPointInside(poly[0], exceptOnBorder: true, exceptOnVertex: true) || baseRoomPoly.IsPointInside(poly[3], exceptOnBorder: true, exceptOnVertex: true))
+            if (baseRoomPoly.IsPointInside(poly[0], false, false) || baseRoomPoly.IsPointInside(poly[3], false, false))
             {
                 return true;
             }

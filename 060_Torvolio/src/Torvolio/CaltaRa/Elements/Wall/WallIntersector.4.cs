@@ -9,7 +9,6 @@ using Torvolio.CyGUI;
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
 
-using Torvolio.DML;
 using Torvolio.CyPlugIn;
 
 namespace Torvolio.CaltaRa.Elements.Wall

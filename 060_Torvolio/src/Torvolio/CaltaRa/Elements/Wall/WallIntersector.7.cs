@@ -5,14 +5,11 @@ using Torvolio.CyMath;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Command;
-using Torvolio.CaltaRa.Types;
 using Torvolio.CyCore;
 using Torvolio.CyCore.CommandCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Aux2d;
 using Torvolio.CyCore.Elements;
 
 namespace Torvolio.CaltaRa.Elements.Wall

@@ -11,7 +11,6 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;
 using Torvolio.CyNcStruct;
-using Torvolio.CyVisu.Rendering.Attrib;
 
 
 namespace Torvolio.CaltaRa.Elements.Wall
@@ -757,20 +756,20 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     {
                         // Which location wall records depends on the face of whichever found
                         // segment is not null. If both are set, both records are added.
-                        if (first.WallSide.Location == CyAEC.WallFaceLocation.Center)
+                        if (first.WallSide.Location == WallFaceLocation.Center)
                             wall.AddToIntersectedWalls(wallToBeModified, IntersectionLocation.Beginning);
 
-                        if (first.WallSide.Location == CyAEC.WallFaceLocation.Left)
+                        if (first.WallSide.Location == WallFaceLocation.Left)
                             wall.AddToIntersectedWalls(wallToBeModified, IntersectionLocation.End);
 
                     }
 
                     if (last != null)
                     {
-                        if (last.WallSide.Location == CyAEC.WallFaceLocation.Center)
+                        if (last.WallSide.Location == WallFaceLocation.Center)
                             wall.AddToIntersectedWalls(wallToBeModified, IntersectionLocation.End);
 
-                        if (last.WallSide.Location == CyAEC.WallFaceLocation.Left)
+                        if (last.WallSide.Location == WallFaceLocation.Left)
                             wall.AddToIntersectedWalls(wallToBeModified, IntersectionLocation.Beginning);
                     }
                     #endregion

@@ -2410,7 +2410,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             }
             catch (Exception ex)
             {
-                CyUtil.Logging.Log(null, ex);
+                Torvolio.PrilaZo.Logging.Log(null, ex);
             }
         }
 

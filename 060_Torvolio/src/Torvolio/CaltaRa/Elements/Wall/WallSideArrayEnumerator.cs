@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 
 using Torvolio.CyMath;
-using Torvolio.PrilaZo.AspectException;
 
 namespace Torvolio.CaltaRa.Elements.Wall
 {

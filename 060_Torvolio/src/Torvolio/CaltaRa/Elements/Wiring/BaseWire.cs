@@ -3,32 +3,27 @@ using System.Runtime.Serialization;
 using System.Text;
 
 using Torvolio.CyMath;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Runtime;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Explode;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI;
 using Infragistics.Win.Misc;
 using System.Windows.Forms;
 using Infragistics.Win;
-using Torvolio.CyCore.RoofPlaneMorph;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Controls.PropGrid;
 using Torvolio.CyCore.Measuring;
 using Torvolio.CaltaRa.Elements.Wiring;
-using Torvolio.CyVisu.Visu3D;
 using Torvolio.CyGUI.Drawing;
 
 namespace Torvolio.CaltaRa.Elements.Wiring

@@ -4,6 +4,7 @@ using System.Runtime.Serialization;
 using System.Security.Permissions;
 
 using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;

@@ -1,4 +1,3 @@
-using Torvolio.CaltaRa.BuildingComponents.Constructions.Models;
 using Torvolio.CyCore.Document;
 using Torvolio.CyCore.Math;
 using Torvolio.CyCore.Undo;

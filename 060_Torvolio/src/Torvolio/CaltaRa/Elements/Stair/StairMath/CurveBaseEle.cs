@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CaltaRa.algorithms;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.Collections;
 
@@ -40,6 +39,11 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         internal CurveBaseEle __nextChainLink;
 
         internal bool __closedPolyline;
+
+        /// <summary>
+        /// Set on flights too short to keep; the landing stair removes them from the chain.
+        /// </summary>
+        internal bool toBeEliminate;
         #endregion
 
         #region Constructors
@@ -189,6 +193,67 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             return null;
         }
 
+        internal void CopyCurveBaseEleValuesFrom(CurveBaseEle source)
+        {
+            setMembers(source);
+        }
+
+        /// <summary>
+        /// Whether the distance along the walking line falls on this element.
+        /// </summary>
+        internal virtual bool IsOnElement(double dist)
+        {
+            return false;
+        }
+
+        /// <summary>
+        /// The 3D points of the spline part that lies on this element.
+        /// </summary>
+        internal virtual Vector3List CreatePointList(Vector2List baseSpline)
+        {
+            return null;
+        }
+
+        internal virtual void SetRadiusAndAngle(double radius, double angle)
+        {
+        }
+
+        internal virtual double GetRadius()
+        {
+            return 0.0;
+        }
+
+        internal virtual double GetMiddleX()
+        {
+            return __dstartX + GetElemLenght() / 2.0;
+        }
+
+        /// <summary>
+        /// The direction angle at the distance absPos along the walking line.
+        /// </summary>
+        internal virtual bool ComputeAngle(double absPos, ref double resAlpha)
+        {
+            return false;
+        }
+
+        /// <summary>
+        /// Intersects the line mBase-mEinh with this element; d is the distance of the hit along
+        /// the walking line.
+        /// </summary>
+        internal virtual bool Intersect(Vector2 mBase, Vector2 mEinh, ref double d, ref Vector2 intersectPoint, double dFitTolerance)
+        {
+            return false;
+        }
+
+        /// <summary>
+        /// Whether the point lies on this finite element; absPos is its distance along the walking
+        /// line.
+        /// </summary>
+        internal virtual bool ptlx_ptlyIsOnElement_finite(double ptlx, double ptly, double dFitTolerance, ref double absPos)
+        {
+            return false;
+        }
+
         public static Vector2List ClippSpline(double startX, double endX, Vector2List commonSpline)
         {
             return ClippSpline(false, startX, endX, commonSpline);
@@ -256,7 +321,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 endIdx = commonSpline.Count - 1;
                 startIdx = endIdx - 1;
             }
-            Vector2 spP = StairCurve.intersectLines(startLine, new Line2(commonSpline[startIdx], commonSpline[endIdx]), 1e-12);
+            Vector2 spP = StairCurve.GetIntersection(startLine, new Line2(commonSpline[startIdx], commonSpline[endIdx]), 1e-12);
             // No intersection, for example on a vertical segment parallel to startLine, makes the
             // whole clip fail.
             if (spP == (Vector2)null)
@@ -292,7 +357,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             }
             // Points are cloned above, but the two interpolated end points are new objects, so the
             // result never shares vectors with commonSpline.
-            spP = StairCurve.intersectLines(endLine, new Line2(commonSpline[pt2Idx], commonSpline[endIdx]), 1e-12);
+            spP = StairCurve.GetIntersection(endLine, new Line2(commonSpline[pt2Idx], commonSpline[endIdx]), 1e-12);
             if (spP == (Vector2)null)
                 return null;
             subSpline.Add(spP);
@@ -351,6 +416,69 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             {
                 return __dstartX + GetElemLenght();
             }
+        }
+
+        /// <summary>
+        /// The next element in the chain.
+        /// </summary>
+        public CurveBaseEle Next
+        {
+            get { return __nextChainLink; }
+            set { __nextChainLink = value; }
+        }
+
+        /// <summary>
+        /// The prior element in the chain.
+        /// </summary>
+        public CurveBaseEle Prev
+        {
+            get { return __priorChainLink; }
+            set { __priorChainLink = value; }
+        }
+
+        /// <summary>
+        /// What the element carries (a flight's staircase, a landing); the same object as Tag.
+        /// </summary>
+        public object Content
+        {
+            get { return __objTag; }
+            set { __objTag = value; }
+        }
+
+        /// <summary>
+        /// The start distance of this element along the walking line.
+        /// </summary>
+        internal double dStartX
+        {
+            get { return __dstartX; }
+            set { __dstartX = value; }
+        }
+
+        /// <summary>
+        /// The x coordinate of the element's start point.
+        /// </summary>
+        internal double dStartY
+        {
+            get { return __dOriginPosX; }
+            set { __dOriginPosX = value; }
+        }
+
+        /// <summary>
+        /// The y coordinate of the element's start point.
+        /// </summary>
+        internal double dZValue
+        {
+            get { return __dOriginPosY; }
+            set { __dOriginPosY = value; }
+        }
+
+        /// <summary>
+        /// The direction angle at the element's start.
+        /// </summary>
+        internal double dBeginAng
+        {
+            get { return __dAngle; }
+            set { __dAngle = value; }
         }
 
         /// <summary>

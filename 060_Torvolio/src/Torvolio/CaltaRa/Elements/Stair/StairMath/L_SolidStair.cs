@@ -15,7 +15,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         /// </summary>
         protected override double GetLandingMinOffset(bool onStart, double stepHeight, double going, double thickness)
         {
-            return SolidFlightStaircase.GetBottomEdgeOffset(onStart, stepHeight, going, thickness);
+            return StraightFlight.GetBottomEdgeOffset(onStart, stepHeight, going, thickness);
         }
 
         public override CySolid.Collections.SolidCollList CreateSolids()
@@ -36,7 +36,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
                 for (CurveBaseEle ele = curves[0]; ele != null; ele = ele.Next)
                 {
-                    var flight = ele as FlightCurveEle;
+                    var flight = ele as ab.LineCurveEle;
                     if (flight != null)
                     {
                         var prevEle = flight.Prev;
@@ -56,7 +56,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 }
                 for (CurveBaseEle ele = curves[0]; ele != null; ele = ele.Next)
                 {
-                    var landing = ele as LandingCurveEle;
+                    var landing = ele as ab.ArcCurveEle;
                     if (landing != null)
                     {
                         LandingElement element = landing.Tag as LandingElement;
@@ -92,10 +92,10 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                 s2.TextureMatrixInverted = new CyMath.Matrix34(m);
                                 solids.Add(s2);
 
-                                var nextElem = ele.Next as FlightCurveEle;
+                                var nextElem = ele.Next as ab.LineCurveEle;
                                 if (nextElem != null)
                                 {
-                                    var nextStair = nextElem.Tag as SolidFlightStaircase;
+                                    var nextStair = nextElem.Tag as StraightFlight;
                                     if (nextStair != null && nextStair.mFlightSolid != null)
                                     {
                                         // A 1.0 high box under the landing panel removes the part
@@ -115,10 +115,10 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                     }
                                 }
 
-                                var previousElem = ele.Prev as FlightCurveEle;
+                                var previousElem = ele.Prev as ab.LineCurveEle;
                                 if (previousElem != null)
                                 {
-                                    var previousStair = previousElem.Tag as SolidFlightStaircase;
+                                    var previousStair = previousElem.Tag as StraightFlight;
                                     if (previousStair != null && previousStair.mFlightSolid != null)
                                     {
                                         // A 1.0 high slab from the panel underside upward trims
@@ -166,7 +166,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             {
                 if (startCut != null)
                 {
-                    var firstStair = Flights[0] as SolidFlightStaircase;
+                    var firstStair = Flights[0] as StraightFlight;
                     if (firstStair != null && firstStair.mFlightSolid != null)
                     {
                         firstStair.mFlightSolid.Difference(startCut);
@@ -174,7 +174,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 }
                 if (endCut != null)
                 {
-                    var lastSection = Flights[Flights.Length - 1] as SolidFlightStaircase;
+                    var lastSection = Flights[Flights.Length - 1] as StraightFlight;
                     if (lastSection != null && lastSection.mFlightSolid != null)
                     {
                         lastSection.mFlightSolid.Difference(endCut);

@@ -26,7 +26,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
                 for (CurveBaseEle ele = curves[0]; ele != null; ele = ele.Next)
                 {
-                    var flight = ele as FlightCurveEle;
+                    var flight = ele as ab.LineCurveEle;
                     if (flight != null)
                     {
                         var prevEle = flight.Prev;
@@ -54,7 +54,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 }
                 for (CurveBaseEle ele = curves[0]; ele != null; ele = ele.Next)
                 {
-                    var landing = ele as LandingCurveEle;
+                    var landing = ele as ab.ArcCurveEle;
                     if (landing != null)
                     {
                         LandingElement element = landing.Tag as LandingElement;

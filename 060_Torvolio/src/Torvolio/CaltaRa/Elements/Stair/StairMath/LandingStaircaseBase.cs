@@ -111,7 +111,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
             for (CurveBaseEle ele = CurveWalkingLine.Elements[0]; ele != null; ele = ele.Next)
             {
-                var landing = ele as LandingCurveEle;
+                var landing = ele as ab.ArcCurveEle;
                 if (landing != null)
                 {
                     LandingElement element = landing.Tag as LandingElement;
@@ -225,12 +225,12 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
             for (CurveBaseEle element = walkingLine[0]; element != null; element = element.Next)
             {
-                var flight = element as FlightCurveEle;
+                var flight = element as ab.LineCurveEle;
 
                 if (flight != null)
                 {
-                    var prevElement = flight.Prev as LandingCurveEle;
-                    var nextElement = flight.Next as LandingCurveEle;
+                    var prevElement = flight.Prev as ab.ArcCurveEle;
+                    var nextElement = flight.Next as ab.ArcCurveEle;
                     int index = walkingLine.IndexOf(element);
 
                     // Only a flight-landing-flight alternation is accepted; a flight with a
@@ -309,7 +309,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             {
                 for (CurveBaseEle ele = CurveWalkingLine.Elements[0]; ele != null; ele = ele.Next)
                 {
-                    if (ele is FlightCurveEle && ele.Prev != null && ele.Next != null &&
+                    if (ele is ab.LineCurveEle && ele.Prev != null && ele.Next != null &&
                         (ele.toBeEliminate || !(ele.GetElemLenght() > mProps.MinDistanceToNextLanding)))
                     {
                         LandingElement prev = ele.Prev.Tag as LandingElement;
@@ -377,7 +377,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
                     foreach (CurveBaseEle ele in walkingLine.Elements)
                     {
-                        if (ele is LandingCurveEle)
+                        if (ele is ab.ArcCurveEle)
                         {
                             ele.Content = new LandingElement(ele, this);
                         }
@@ -394,7 +394,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                     for (CurveBaseEle ele = walkingLine.Elements[0]; ele != null; ele = ele.Next)
                     {
                         System.Diagnostics.Trace.WriteLine(ele.ToString());
-                        if (ele is FlightCurveEle)
+                        if (ele is ab.LineCurveEle)
                         {
                             // Each flight gets its own copy of the properties with an empty
                             // outline; its two end points are added later.
@@ -411,7 +411,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                     break;
                                 case eStairType.SolidStaircase:
                                     {
-                                        var sc = new SolidFlightStaircase(props);
+                                        var sc = new StraightFlight(props);
                                         sc.IsLandingFlight = true;
                                         ele.Content = sc;
                                     }
@@ -425,14 +425,14 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                     break;
                                 case eStairType.SolidLanding:
                                     {
-                                        var sc = new SolidFlightStaircase(props);
+                                        var sc = new StraightFlight(props);
                                         sc.IsLandingFlight = true;
                                         ele.Content = sc;
                                     }
                                     break;
                                 default:
                                     {
-                                        var sc = new SolidFlightStaircase(props);
+                                        var sc = new StraightFlight(props);
                                         sc.IsLandingFlight = true;
                                         ele.Content = sc;
                                     }
@@ -467,7 +467,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                             double d = -offset;
                             if (mArcElements.Count > 0)
                             {
-                                var last = mArcElements[mArcElements.Count - 1] as LandingCurveEle;
+                                var last = mArcElements[mArcElements.Count - 1] as ab.ArcCurveEle;
                                 LandingElement lele = last.Tag as LandingElement;
                                 lele.mOffsetEnd = d;
                             }
@@ -519,8 +519,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
                     mp.InputMode = eStairSide.Center;
 
-                    LandingCurveEle eleStart = ele.Prev as LandingCurveEle;
-                    LandingCurveEle eleEnd = ele.Next as LandingCurveEle;
+                    ab.ArcCurveEle eleStart = ele.Prev as ab.ArcCurveEle;
+                    ab.ArcCurveEle eleEnd = ele.Next as ab.ArcCurveEle;
 
                     if (stair.mProps.StairSteps < 1)
                         return false;
@@ -824,7 +824,7 @@ double len, out int cntSteps, out double heightStep, out double going)
 
                 for (CurveBaseEle ele = curves[0]; ele != null; ele = ele.Next)
                 {
-                    var flight = ele as FlightCurveEle;
+                    var flight = ele as ab.LineCurveEle;
                     if (flight != null)
                     {
                         var fl = flight.Content as StaircaseBase;
@@ -848,7 +848,7 @@ double len, out int cntSteps, out double heightStep, out double going)
                 for (CurveBaseEle ele = curves[0]; ele != null; ele = ele.Next)
 
                 {
-                    var landing = ele as LandingCurveEle;
+                    var landing = ele as ab.ArcCurveEle;
                     if (landing != null)
                     {
                         var elem = landing.Tag as LandingElement;
@@ -877,10 +877,10 @@ double len, out int cntSteps, out double heightStep, out double going)
                             }
                             ssList.Add(scsNew);
 
-                            var nextElem = ele.Next as FlightCurveEle;
+                            var nextElem = ele.Next as ab.LineCurveEle;
                             if (nextElem != null)
                             {
-                                var nextStair = nextElem.Tag as SolidFlightStaircase;
+                                var nextStair = nextElem.Tag as StraightFlight;
                                 if (nextStair != null && nextStair.mFlightSolid != null)
                                 {
                                     var h = 1.0;
@@ -938,7 +938,7 @@ double len, out int cntSteps, out double heightStep, out double going)
             }
             catch
             {
-                throw new CyUtil.BaseArgumentException(
+                throw new Torvolio.PrilaZo.BaseArgumentException(
                     ResourceHelper.GetString("ErrCantCreateReplacementSolid"));
             }
         }

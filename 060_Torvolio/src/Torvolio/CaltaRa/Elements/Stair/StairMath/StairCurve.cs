@@ -240,7 +240,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 			// create spline
 			CyMath.Collections.Vector2List spts = CreateSpline(wps);
-			spts = ab.K.PolyCleanUp(2, spts, dMLs, dMLs);
+			spts = ab.UsefulFormulas.PolyCleanUp(2, spts, dMLs, dMLs);
 			return spts;
 		}
 
@@ -257,12 +257,12 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			{
 				CurveBaseEle rElement = mElements[j];
 
-				rElement.cea = null;
-				rElement.ceb = null;
+				rElement.Next = null;
+				rElement.Prev = null;
 				if (j < i)
-					rElement.cea = mElements[j + 1];
+					rElement.Next = mElements[j + 1];
 				if (j > 0)
-					rElement.ceb = mElements[j - 1];
+					rElement.Prev = mElements[j - 1];
 			}
 		}
 		//
@@ -349,7 +349,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					return -1;
 
 				for (int i = 0; i < mElements.Count; i++)
-					if (mElements[i].__nd72580ad710d0fa437ccbeb0(dDistance))
+					if (mElements[i].IsOnElement(dDistance))
 						return i;
 
 				// special case - end position 
@@ -384,7 +384,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			if (num < 0)
 				return -1;
 
-			if (!mElements[num].__nad28accc786323fefc194342(dDistance, ref dAngle))
+			if (!mElements[num].ComputeAngle(dDistance, ref dAngle))
 				return -1;
 			return num;
 		}
@@ -508,7 +508,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// then					-pi ... 0 
 		// no angle				500
 		//
-		internal double GetAngle(ab.N s1, ab.N s2)
+		internal double GetAngle(Line2Dl s1, Line2Dl s2)
 		{
 			double dPI = 2.0 * Math.PI;
 
@@ -598,7 +598,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// modify element act on radius
 		// add halfs of  radii and return modified element
 		//
-		internal bool TrimStart(double dRad, double dAngle, ref ab.N s)
+		internal bool TrimStart(double dRad, double dAngle, ref Line2Dl s)
 		{
 			// compute size of spare space
 			if (Math.Abs(dRad) < 0.00000001)
@@ -659,7 +659,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// modify element act on radius
 		// add halfs of  radii and return modified element
 		//
-		internal bool TrimEnd(double dRad, double dAngle, ref ab.N s)
+		internal bool TrimEnd(double dRad, double dAngle, ref Line2Dl s)
 		{
 			// sanity checks
 			if (Math.Abs(dRad) < 0.00000001)
@@ -718,7 +718,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// add a new line
 		//
-		internal bool AddLine(int nIndex, ab.N s)
+		internal bool AddLine(int nIndex, Line2Dl s)
 		{
 			try
 			{
@@ -726,9 +726,9 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					return false;
 
 				if (nIndex == mElements.Count)
-					mElements.Add(new ab.k());
+					mElements.Add(new ab.LineCurveEle());
 				else
-					mElements[nIndex] = new ab.k();
+					mElements[nIndex] = new ab.LineCurveEle();
 
 				// set up startpoints
 				mElements[nIndex].SetElement(s.x1, s.y1, s.x2, s.y2);
@@ -749,7 +749,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// add new transition 
 		// between line nIndex and this before line nIndex
 		//
-		internal bool AddTransition(int nIndex, double dx, double dy, ab.N s)
+		internal bool AddTransition(int nIndex, double dx, double dy, Line2Dl s)
 		{
 			try
 			{
@@ -771,7 +771,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					return false;
 
 				// prepare first bow
-				ab.N t1 = new ab.N();
+				Line2Dl t1 = new Line2Dl();
 
 				t1.x2 = s.x1;
 				t1.y2 = s.y1;
@@ -788,7 +788,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					return false;
 
 				// prepare second bow
-				ab.N t3 = new ab.N();
+				Line2Dl t3 = new Line2Dl();
 
 				t3.x1 = s.x2;
 				t3.y1 = s.y2;
@@ -808,18 +808,18 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// add new transition between line nIndex
 		// and this before line nIndex
 		//
-		internal bool AddArc(int nIndex, ab.N s, double dRad, double dAngle)
+		internal bool AddArc(int nIndex, Line2Dl s, double dRad, double dAngle)
 		{
 			try
 			{
 				if (nIndex == mElements.Count)
-					mElements.Add(new ab.J());
+					mElements.Add(new ab.ArcCurveEle());
 				else
-					mElements[nIndex] = new ab.J();
+					mElements[nIndex] = new ab.ArcCurveEle();
 
 				// set up startpoints
 				mElements[nIndex].SetElement(s.x1, s.y1, s.x2, s.y2);
-				mElements[nIndex].__nafba6eccf04fe4e158552a33(dRad, dAngle);
+				mElements[nIndex].SetRadiusAndAngle(dRad, dAngle);
 				mElements[nIndex].SetStartX(mLength);
 
 				// modiify curve length
@@ -838,18 +838,18 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// compute both centers
 		// method copes with bow boundings 
 		//
-		internal bool ConnectArcs(ab.J k1, ab.J k2, out ab.N nCon)
+		internal bool ConnectArcs(ab.ArcCurveEle k1, ab.ArcCurveEle k2, out Line2Dl nCon)
 		{
-			nCon = new ab.N();
+			nCon = new Line2Dl();
 
 			CyMath.Vector2 pM1 = new CyMath.Vector2(k1.Center);
 			CyMath.Vector2 pM2 = new CyMath.Vector2(k2.Center);
 
 			CyMath.Vector2 dist = new CyMath.Vector2();
-			ab.N s1 = new ab.N();
-			ab.N s2 = new ab.N();
-			ab.N s3 = new ab.N();
-			ab.N s4 = new ab.N();
+			Line2Dl s1 = new Line2Dl();
+			Line2Dl s2 = new Line2Dl();
+			Line2Dl s3 = new Line2Dl();
+			Line2Dl s4 = new Line2Dl();
 			double d1 = CyMath.Util.Abs(k1.mdRadius);
 			double d2 = CyMath.Util.Abs(k2.mdRadius);
 
@@ -970,9 +970,9 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// compute all possible solutions
 		// control odd version
 		//
-		internal bool FilletStart(double dRad, ab.N s1, out CurveBaseEle retValue)
+		internal bool FilletStart(double dRad, Line2Dl s1, out CurveBaseEle retValue)
 		{
-			retValue = new ab.J();
+			retValue = new ab.ArcCurveEle();
 
 			if (s1.GetLenght() < 0.00000001)
 				return false;
@@ -982,12 +982,12 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			s1.GetProjektionen(out dx, out dy);
 			// dRad enters as an angle in degrees here; the start segment points backwards from s1
 			// rotated by twice dRad.
-			d = ab.K.atan2(dy, dx) * 180.0 / Math.PI - 180.0 + 2 * dRad;
+			d = ab.UsefulFormulas.atan2(dy, dx) * 180.0 / Math.PI - 180.0 + 2 * dRad;
 
-			ab.N s2 = new ab.N();
+			Line2Dl s2 = new Line2Dl();
 
 			// prepare new polyline
-			ab.N s3 = new ab.N(s1);
+			Line2Dl s3 = new Line2Dl(s1);
 
 			if (s3.GetLenght() < 0.00000001)
 				return false;
@@ -1016,7 +1016,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				if (TrimEnd(r, a, ref s2))
 				{
 					retValue.SetElement(s2.x1, s2.y1, s2.x2, s2.y2);
-					retValue.__nafba6eccf04fe4e158552a33(r, a);
+					retValue.SetRadiusAndAngle(r, a);
 					return true;
 				}
 			}
@@ -1025,7 +1025,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				if (TrimEnd(r, a, ref s2))
 				{
 					retValue.SetElement(s2.x1, s2.y1, s2.x2, s2.y2);
-					retValue.__nafba6eccf04fe4e158552a33(r, a);
+					retValue.SetRadiusAndAngle(r, a);
 					return true;
 				}
 			}
@@ -1037,9 +1037,9 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// compute all possible solutions
 		// control even version
 		//
-		internal bool FilletEnd(double dRad, ab.N s1, out CurveBaseEle retValue)
+		internal bool FilletEnd(double dRad, Line2Dl s1, out CurveBaseEle retValue)
 		{
-			retValue = new ab.J();
+			retValue = new ab.ArcCurveEle();
 
 			if (s1.GetLenght() < 0.00000001)
 				return false;
@@ -1047,11 +1047,11 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			// get starting angle
 			double dx, dy, d;
 			s1.GetProjektionen(out dx, out dy);
-			d = ab.K.atan2(dy, dx) * 180.0 / Math.PI + 2 * dRad;
+			d = ab.UsefulFormulas.atan2(dy, dx) * 180.0 / Math.PI + 2 * dRad;
 
 			// prepare new polyline
-			ab.N s3 = new ab.N(s1);
-			ab.N s2 = new ab.N();
+			Line2Dl s3 = new Line2Dl(s1);
+			Line2Dl s2 = new Line2Dl();
 
 			s2.x1 = s3.x2;
 			s2.y1 = s3.y2;
@@ -1082,7 +1082,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				if (TrimEnd(r, a, ref s3))
 				{
 					retValue.SetElement(s3.x1, s3.y1, s3.x2, s3.y2);
-					retValue.__nafba6eccf04fe4e158552a33(r, a);
+					retValue.SetRadiusAndAngle(r, a);
 					return true;
 				}
 			}
@@ -1091,7 +1091,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				if (TrimEnd(r, a, ref s3))
 				{
 					retValue.SetElement(s3.x1, s3.y1, s3.x2, s3.y2);
-					retValue.__nafba6eccf04fe4e158552a33(r, a);
+					retValue.SetRadiusAndAngle(r, a);
 					return true;
 				}
 			}
@@ -1102,13 +1102,13 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		// compute connection between to bows
 		// without radius between
 		//
-		internal bool ConnectArcsDirect(ab.N s1, ab.N s2, out CurveBaseEle retValue)
+		internal bool ConnectArcsDirect(Line2Dl s1, Line2Dl s2, out CurveBaseEle retValue)
 		{
-			retValue = new ab.J();
+			retValue = new ab.ArcCurveEle();
 
 			// prepare new polyline
-			ab.N s3 = new ab.N(s1);
-			ab.N s4 = new ab.N(s2);
+			Line2Dl s3 = new Line2Dl(s1);
+			Line2Dl s4 = new Line2Dl(s2);
 
 			// control for intersection angle
 			double a = GetAngle(s3, s4);
@@ -1119,7 +1119,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			if (TrimEnd(r, a, ref s3))
 			{
 				retValue.SetElement(s3.x1, s3.y1, s3.x2, s3.y2);
-				retValue.__nafba6eccf04fe4e158552a33(r, a);
+				retValue.SetRadiusAndAngle(r, a);
 				return true;
 			}
 
@@ -1128,7 +1128,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// fillet between two lines
 		//
-		internal bool Fillet(int nIndex, ab.N s1, ab.N s2)
+		internal bool Fillet(int nIndex, Line2Dl s1, Line2Dl s2)
 		{
 			// compute angle
 			double dAngl = GetAngle(s1, s2);
@@ -1147,7 +1147,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// fillet between two lines
 		//
-		internal bool Fillet(int nIndex, double dRad, ab.N s1, ab.N s2)
+		internal bool Fillet(int nIndex, double dRad, Line2Dl s1, Line2Dl s2)
 		{
 			// compute fillet angle
 			double dAngle = GetAngle(s1, s2);
@@ -1165,7 +1165,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// compute fillet between line and startbow
 		//
-		internal bool FilletStart(double dRad, ab.J k1)
+		internal bool FilletStart(double dRad, ab.ArcCurveEle k1)
 		{
 			// remove all objects
 			mElements.Clear();
@@ -1175,7 +1175,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				return false;
 
 			// prepare new center element
-			ab.N s = new ab.N();
+			Line2Dl s = new Line2Dl();
 
 			double dPI = 2.0 * Math.PI;
 
@@ -1195,7 +1195,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			{
 				// The start tangent angle is the radius direction turned by -90 degrees for a
 				// positive radius and +90 for a negative one, then folded into [0, 2pi).
-				angle = ab.K.atan2(s.y2 - s.y1, s.x2 - s.x1) - (0.5 * Math.PI);
+				angle = ab.UsefulFormulas.atan2(s.y2 - s.y1, s.x2 - s.x1) - (0.5 * Math.PI);
 				if (Math.Abs(angle) < Math.Pow(10.0, -8.0))
 					angle = 0;
 				if (angle < (-Math.Pow(10.0, -8.0)))
@@ -1203,7 +1203,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			else
 			{
-				angle = ab.K.atan2(s.y2 - s.y1, s.x2 - s.x1) + (0.5 * Math.PI);
+				angle = ab.UsefulFormulas.atan2(s.y2 - s.y1, s.x2 - s.x1) + (0.5 * Math.PI);
 				if (Math.Abs(angle) < Math.Pow(10.0, -8.0))
 					angle = 0;
 				if (angle > dPI + Math.Pow(10.0, -8.0))
@@ -1211,13 +1211,13 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 
 			// copy start - element
-			ab.J t = new ab.J(k1);
+			ab.ArcCurveEle t = new ab.ArcCurveEle(k1);
 
-			t.cdt = s.p2.x;
-			t.cdu = s.p2.y;
+			t.dStartY = s.p2.x;
+			t.dZValue = s.p2.y;
 			t.mLenght = k1.mLenght / 2.0;
 			t.mdAngle = k1.mdAngle / 2.0;
-			t.cdv = angle;
+			t.dBeginAng = angle;
 
 			mLength = mLength + k1.mLenght / 2.0;
 			mElements.Add(t);
@@ -1226,7 +1226,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// fillet at end 
 		//
-		internal bool FilletEnd(int n, double dRad, ab.J k2)
+		internal bool FilletEnd(int n, double dRad, ab.ArcCurveEle k2)
 		{
 			try
 			{
@@ -1239,11 +1239,11 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 				// Replaces element n with the first half of k2; n must already exist or the catch
 				// returns false.
-				mElements[n] = new ab.J(k2);
-				ab.J t = mElements[n] as ab.J;
+				mElements[n] = new ab.ArcCurveEle(k2);
+				ab.ArcCurveEle t = mElements[n] as ab.ArcCurveEle;
 				t.mLenght = k2.mLenght / 2.0;
 				t.mdAngle = k2.mdAngle / 2.0;
-				t.cdw = mLength;
+				t.dStartX = mLength;
 				mLength = mLength + k2.mLenght / 2.0;
 
 				// done
@@ -1258,7 +1258,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//  treats fillet between last
 		//  line element and new end
 		//
-		internal bool FilletLines(ab.N dLn, ab.N s2)
+		internal bool FilletLines(Line2Dl dLn, Line2Dl s2)
 		{
 			if (dLn.GetLenght() < 0.00000001)
 				return false;
@@ -1296,7 +1296,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// compute fillet between parallel lines
 		//
-		internal bool FilletLines(double dRad, ab.N lastElem, ab.N newLastElem)
+		internal bool FilletLines(double dRad, Line2Dl lastElem, Line2Dl newLastElem)
 		{
 			if (lastElem.GetLenght() < 0.00000001)
 				return false;
@@ -1335,7 +1335,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// CheckKollisions
 		//
-		internal static bool HasCollisions(ab.o rElements)
+		internal static bool HasCollisions(Line2DlCollection rElements)
 		{
 			int nCount = rElements.Count;
 			for (int i = 0; i < nCount; i++)
@@ -1353,7 +1353,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 							return true;
 
 						// lines intersect
-						if (ab.N.bCrossStrecke(rElements[i], rElements[j]))
+						if (Line2Dl.bCrossStrecke(rElements[i], rElements[j]))
 							return true;
 					}
 				}
@@ -1377,7 +1377,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			CyMath.Vector3 v2 = new CyMath.Vector3();
 			for (int i = 0; i < Elements.Count; i++)
 			{
-				ab.J j1 = Elements[i] as ab.J;
+				ab.ArcCurveEle j1 = Elements[i] as ab.ArcCurveEle;
 				if (j1 != null)
 				{
 					// get angle in endpoint
@@ -1388,9 +1388,9 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						double dAngle = 0;
 						double dAngleNext = 0;
 
-						if (!j1.__nad28accc786323fefc194342(j1.cdw + j1.GetElemLenght(), ref dAngle))
+						if (!j1.ComputeAngle(j1.dStartX + j1.GetElemLenght(), ref dAngle))
 							return false;
-						if (!rBbe.__nad28accc786323fefc194342(rBbe.cdw, ref dAngleNext))
+						if (!rBbe.ComputeAngle(rBbe.dStartX, ref dAngleNext))
 							return false;
 
 						v1.x = (double)Math.Cos(dAngle);
@@ -1411,10 +1411,10 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 						double dAngle = 0;
 						double dAngleNext = 0;
-						if (!j1.__nad28accc786323fefc194342(j1.cdw, ref dAngle))
+						if (!j1.ComputeAngle(j1.dStartX, ref dAngle))
 							return false;
 
-						if (!rBbe.__nad28accc786323fefc194342(rBbe.cdw + rBbe.GetElemLenght(), ref dAngleNext))
+						if (!rBbe.ComputeAngle(rBbe.dStartX + rBbe.GetElemLenght(), ref dAngleNext))
 							return false;
 
 						v1.x = (double)Math.Cos(dAngle);
@@ -1443,7 +1443,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				if (i >= mElements.Count)
 					return false;
 
-				return (mElements[i] is ab.J) ? true : false;
+				return (mElements[i] is ab.ArcCurveEle) ? true : false;
 			}
 			catch 
 			{
@@ -1461,7 +1461,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				if (ind >= mElements.Count)
 					return false;
 
-				return (mElements[ind] is ab.k) ? true : false;
+				return (mElements[ind] is ab.LineCurveEle) ? true : false;
 			}
 			catch 
 			{
@@ -1499,7 +1499,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					return true;
 
 				// pruefe ob tangential
-				return (CyMath.Util.Abs(mElements[n1].__n6e2ef2cd1fe413bdf18c1511() + mElements[n2].__n6e2ef2cd1fe413bdf18c1511()) < 0.00000001) ? true : false;
+				return (CyMath.Util.Abs(mElements[n1].GetRadius() + mElements[n2].GetRadius()) < 0.00000001) ? true : false;
 			}
 
 			// failure
@@ -1586,7 +1586,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		{
 			try
 			{
-				return mElements[at].__n994124338a664845e48a1f53();
+				return mElements[at].dZValue;
 			}
 			catch 
 			{
@@ -1632,14 +1632,14 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 				// get tangential dirction
 				double dAngleC = 0;
-				if (!mElements[nEleIndex].__nad28accc786323fefc194342(dAt, ref dAngleC))
+				if (!mElements[nEleIndex].ComputeAngle(dAt, ref dAngleC))
 				{
 					nEleIndex = -1;
 					return;
 				}
 
 				// translate direction regarding curve direction
-				if (yDown && mElements[nEleIndex].__n6e2ef2cd1fe413bdf18c1511() > 0.000001)
+				if (yDown && mElements[nEleIndex].GetRadius() > 0.000001)
 					dAngleC = dAngleC + dAngle * Math.PI / 180 + Math.PI / 2;
 				else
 					dAngleC = dAngleC + dAngle * Math.PI / 180 - Math.PI / 2;
@@ -1682,7 +1682,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				for (int i = 0; i < mElements.Count; i++)
 				{
 					CurveBaseEle ccb = mElements[i] as CurveBaseEle;
-					if (ccb.__nf58393864de862b157e39dc5(vStart, vEnd, ref typ2, ref adN2, dTD))
+					if (ccb.Intersect(vStart, vEnd, ref typ2, ref adN2, dTD))
 					{
 						dE = vStart.GetDistanceTo(adN2);
 						if (dE < dMS)
@@ -1734,6 +1734,36 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 		}
 
+		// The winder and border code call these members under these names as well.
+		internal bool cia(int nNum, double dGoing, double dStairHeight) { return CreateStepPoints(nNum, dGoing, dStairHeight); }
+		internal StepPoint cih(int n) { return GetStepPoint(n); }
+		internal int chg(double dDistance, ref CyMath.Vector2 rPt) { return GetPositionAt(dDistance, ref rPt); }
+		internal bool chj(int nEleIndex, ref double dX) { return GetElementStart(nEleIndex, ref dX); }
+		internal double cic(int nIndex) { return GetGoing(nIndex); }
+		internal void cie(double dAt, double dAngle, double dDist, ref CyMath.Vector2 rpC, ref CyMath.Vector2 rp, ref int nEleIndex) { GetLegPosition(dAt, dAngle, dDist, ref rpC, ref rp, ref nEleIndex); }
+		internal int cif(CyMath.Vector2 vStart, CyMath.Vector2 vEnd, ref double typ, ref CyMath.Vector2 adN, double dTD) { return FindElement(vStart, vEnd, ref typ, ref adN, dTD); }
+		internal double chy(int nIndex) { return GetElementLength(nIndex); }
+		internal double cid(int nIndex) { double dX = 0.0; GetElementStart(nIndex, ref dX); return dX; }
+		internal static CyMath.Collections.Vector2List chb(CyMath.Collections.Vector2List wps) { return CreateSpline(wps); }
+		internal int Cut(CyMath.Vector2 vStart, CyMath.Vector2 vEnd, ref double dDistance, ref CyMath.Vector2 rPt, double dTD) { return FindElement(vStart, vEnd, ref dDistance, ref rPt, dTD); }
+		internal int GetBorderCutPoint(CyMath.Vector2 vStart, CyMath.Vector2 vEnd, ref double dDistance, ref CyMath.Vector2 rPt, double dTD) { return FindElement(vStart, vEnd, ref dDistance, ref rPt, dTD); }
+		internal bool NextPoint(ref CyMath.Vector2 rPt) { return NextPosition(ref rPt); }
+		internal int GetPositionXY(double dDistance, ref CyMath.Vector2 rPt) { return GetPositionAt(dDistance, ref rPt); }
+		internal int GetStartPoint(double dDistance, ref CyMath.Vector2 rPt) { return GetPositionAt(dDistance, ref rPt); }
+		internal bool InitElements(int nElemAnz) { return PrepareRead(nElemAnz); }
+		internal bool DivideCurve(int nNum, double dGoing, double dStairHeight) { return CreateStepPoints(nNum, dGoing, dStairHeight); }
+		internal bool SetLine(int nIndex, Line2Dl s) { return AddLine(nIndex, s); }
+		internal bool SetArc(int nIndex, Line2Dl s1, Line2Dl s2) { return Fillet(nIndex, s1, s2); }
+		internal bool SetArc(int nIndex, double dRad, Line2Dl s1, Line2Dl s2) { return Fillet(nIndex, dRad, s1, s2); }
+		internal void GetCommonBorderPoints(double dAt, double dAngle, double dDist, ref CyMath.Vector2 rpC, ref CyMath.Vector2 rp, ref int nEleIndex) { GetLegPosition(dAt, dAngle, dDist, ref rpC, ref rp, ref nEleIndex); }
+		internal void GetProjectionLineFromDistance(double dAt, double dAngle, double dDist, bool yDown, ref CyMath.Vector2 rpC, ref CyMath.Vector2 rp, ref int nEleIndex) { GetLegPosition(dAt, dAngle, dDist, yDown, ref rpC, ref rp, ref nEleIndex); }
+		internal bool StartElement(double dRad, Line2Dl s1, out CurveBaseEle retValue) { return FilletStart(dRad, s1, out retValue); }
+		internal bool StartElement(double dRad, ab.ArcCurveEle k1) { return FilletStart(dRad, k1); }
+		internal bool EndElement(double dRad, Line2Dl s1, out CurveBaseEle retValue) { return FilletEnd(dRad, s1, out retValue); }
+		internal bool EndElement(int n, double dRad, ab.ArcCurveEle k2) { return FilletEnd(n, dRad, k2); }
+		internal bool InnerElement(Line2Dl s1, Line2Dl s2, out CurveBaseEle retValue) { return ConnectArcsDirect(s1, s2, out retValue); }
+		internal bool ConnectLines(ab.ArcCurveEle k1, ab.ArcCurveEle k2, out Line2Dl nCon) { return ConnectArcs(k1, k2, out nCon); }
+
 		internal int GetStepCount()
 		{
 			return CntSteps;
@@ -1762,7 +1792,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// check that two lines are not parallel
 		//
-		private static bool AreNotParallel(ab.N aLine, ab.N rLine, double dAmb)
+		private static bool AreNotParallel(Line2Dl aLine, Line2Dl rLine, double dAmb)
 		{
 			CyMath.Vector2 vL1 = aLine.p2 - aLine.p1;
 			CyMath.Vector2 vL2 = rLine.p2 - rLine.p1;
@@ -1795,13 +1825,13 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					mStepCoords[i].x = 1e+99;
 					mStepCoords[i].y = 1e+99;
 				}
-				ab.N[] arS1 = new ab.N[nC + 2];
-				ab.N[] arS2 = new ab.N[nC + 2];
+				Line2Dl[] arS1 = new Line2Dl[nC + 2];
+				Line2Dl[] arS2 = new Line2Dl[nC + 2];
 				double[] arAngl = new double[nC + 2];
 				for (i = 0; i < nC + 2; i++)
 				{
-					arS1[i] = new ab.N();
-					arS2[i] = new ab.N();
+					arS1[i] = new Line2Dl();
+					arS2[i] = new Line2Dl();
 				}
 
 				double dT = 0;
@@ -1835,7 +1865,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 								dStartX = arS1[0].p1.x;
 								dStartY = arS1[0].p1.y;
 								// Read before p2.x is assigned for n == 0, so this holds the value
-								// the new ab.N was created with, not the going of the first tread.
+								// the new Line2Dl was created with, not the going of the first tread.
 								dFirstGoing = arS1[0].p2.x - dStartX;
 							}
 							arS1[n].p2.x = d2;
@@ -1915,7 +1945,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						dOffset = dDistance;
 					}
 
-					ab.K.MoveParallel(arS2[i], dOffset, ref arS2[i]);
+					ab.UsefulFormulas.MoveParallel(arS2[i], dOffset, ref arS2[i]);
 				}
 
 				// pass two
@@ -1929,7 +1959,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				}
 				else
 				{
-					Torvolio.PrilaZo.Logging.Log(this, "error !", CyUtil.LoggingType.debug);
+					Torvolio.PrilaZo.Logging.Log(this, "error !", Torvolio.PrilaZo.LoggingType.Debug);
 					return false;
 				}
 
@@ -1942,7 +1972,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					if (arS2[nIndex].p1.GetDistanceTo(arS2[nIndex].p2) < Math.Pow(10.0, -8.0))
 						continue;
 
-					dT = ab.K.GetDistanePointLine(arS2[nIndex].p1, arS2[nIndex].p2, arS2[i].p2);
+					dT = ab.UsefulFormulas.GetDistanePointLine(arS2[nIndex].p1, arS2[nIndex].p2, arS2[i].p2);
 
 					// When the next segment's end lies within 0.0001 of the current line, the two
 					// are treated as collinear and the next start is used directly instead of an
@@ -1961,7 +1991,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 							}
 							else
 							{
-								Torvolio.PrilaZo.Logging.Log(this, "error !", CyUtil.LoggingType.debug);
+								Torvolio.PrilaZo.Logging.Log(this, "error !", Torvolio.PrilaZo.LoggingType.Debug);
 								return false;
 							}
 						}
@@ -2048,7 +2078,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					continue;
 
 				// control passing point
-				if (ab.K.IsOnLine(vt, rSsl, Math.Pow(10.0, -8.0)))
+				if (ab.UsefulFormulas.IsOnLine(vt, rSsl, Math.Pow(10.0, -8.0)))
 				{
 					dLength = vt.y - 0.0;
 					break;
@@ -2075,7 +2105,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 				for (int i = 0; i < mElements.Count; i++)
 				{
-					if (mElements[i].__n440c9246e68f493d99c92b7c(dX, dY, dToleranz, ref dResult))
+					if (mElements[i].ptlx_ptlyIsOnElement_finite(dX, dY, dToleranz, ref dResult))
 					{
 						dPos = dResult;
 						return i;
@@ -2121,7 +2151,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// fillet if same line or to short line 
 		//
-		internal static double GetFilletRadius(double dRadius, ab.N s1, ab.N s2)
+		internal static double GetFilletRadius(double dRadius, Line2Dl s1, Line2Dl s2)
 		{
 			//
 			// set max to 49%
@@ -2139,7 +2169,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		//
 		// compute fillet radius between parallel lines
 		//
-		internal static double GetFilletRadius(ab.N lastElem, ab.N newLastElem)
+		internal static double GetFilletRadius(Line2Dl lastElem, Line2Dl newLastElem)
 		{
 			// sanity check
 			if (lastElem.GetLenght() < 0.00000001)
@@ -2158,7 +2188,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			double dIntersectionDistance = 0;
 
             // morph last elem towards plant level distance from 
-            ab.N rLe = new ab.N(), rNle = new ab.N();
+            Line2Dl rLe = new Line2Dl(), rNle = new Line2Dl();
             rLe.x1 = lastElem.x2;
             rLe.y1 = lastElem.y2;
 			dX1 = (lastElem.x2 - lastElem.x1) / lastElem.Length;

@@ -50,8 +50,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             {
                 // Swaps start and end when they are given in descending order, so both borders are
                 // walked forward.
-                XYZMath.K.ChangeWhenStartLowerEnd(ref dStartPosLeft, ref dEndDistanceLeft);
-                XYZMath.K.ChangeWhenStartLowerEnd(ref dStartPosRight, ref dEndDistanceRight);
+                ab.UsefulFormulas.ChangeWhenStartLowerEnd(ref dStartPosLeft, ref dEndDistanceLeft);
+                ab.UsefulFormulas.ChangeWhenStartLowerEnd(ref dStartPosRight, ref dEndDistanceRight);
 
                 Poly2 newPoly = new Poly2();
 

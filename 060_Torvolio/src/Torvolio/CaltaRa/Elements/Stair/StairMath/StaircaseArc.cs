@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						if( be.GetPositionXY(be.StartX,ref stp2) 
 							&& be.GetPositionXY(be.EndX,ref endp2))
 						{
-							Vector3List added = be.CreateVerticesFromVector2List(sl);
+							Vector3List added = be.CreatePointList(sl);
 							if(be is SegmentBogen)
 							{
 								foreach(Vector3 v in added)

@@ -9,12 +9,10 @@ using Torvolio.CyCore.Catalog;
 using Torvolio.CyCore.Session;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Win;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Primitives;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyNcStruct.Lib3D;
@@ -32,7 +30,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		internal double mBorderDistanceLeft;
 		internal double mBorderDistanceRight;
 		internal double mXOffset;
-		internal DisorationCollection mDisoration;
+		internal StaircaseDisoration mDisoration;
 		internal eFlightEndTyp mFlightEndTyp;
 		internal bool mOption;
 		private double mBaseLevel;
@@ -126,6 +124,11 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			return true;
 		}
+		/// <summary>
+		/// Set on the flights a landing stair builds between its landings.
+		/// </summary>
+		internal bool IsLandingFlight { get; set; }
+
 		/// <summary>
 		/// The number of goings is always one fewer than the number of steps.
 		/// </summary>
@@ -268,7 +271,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				{
 					throw new BaseArgumentException(ResourceHelper.GetString("ErrStairDivisionCurveNotPosible"));
 				}
-				this.mDisoration = new DisorationCollection(this);
+				this.mDisoration = new StaircaseDisoration(this);
 				// One slot more than the outline points, because the walking line can have at most
 				// one arc per outline corner.
 				this.mDisoration.SetCountEle(this.mProps.InputPolygon.Points.Count + 1);
@@ -374,10 +377,10 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				double num9 = curveWalkingLine.Lenght - 0.5 * this.mProps.Going;
 				for (num = 0; num < this.mDisoration.Elements.Count; num++)
 				{
-					DisorationCollectionEle aele = this.mDisoration.Elements[num];
+					StaircaseDisorationElement aele = this.mDisoration.Elements[num];
 					// Reads one element past the current one. A null return marks the last zone,
 					// which keeps the end-of-line limit.
-					DisorationCollectionEle aele2 = this.mDisoration.Elements[num + 1];
+					StaircaseDisorationElement aele2 = this.mDisoration.Elements[num + 1];
 					if (aele2 != null)
 					{
 						// The border between two zones is the midpoint between one zone's end and
@@ -485,7 +488,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, "ComputeDivision", ex, LoggingType.Exception);
+				Logging.Log(this, "ComputeDivision", ex, LoggingType.ExceptionCaught);
 			}
 			return false;
 		}
@@ -577,7 +580,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						ncNode.TransformCoordinates(true, matrix);
 						double num4 = 0.005;
 						int num5 = vector2List.Count - 1;
-						Line2 lineFromSpline = StairGeoHelper.GetLineFromSpline(vector2List, 0, num4);
+						Line2 lineFromSpline = ab.UsefulFormulas.GetLineFromSpline(vector2List, 0, num4);
 						if (lineFromSpline == null)
 						{
 							return solidCollList;
@@ -629,7 +632,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 								num7 -= 0.08;
 								num9 = -num;
 							}
-							Line2 lineFromSpline2 = StairGeoHelper.GetLineFromSpline(vector2List, num5, num4);
+							Line2 lineFromSpline2 = ab.UsefulFormulas.GetLineFromSpline(vector2List, num5, num4);
 							if (lineFromSpline2 == null)
 							{
 								return solidCollList;
@@ -1056,7 +1059,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					{
 						if (last < 2)
 						{
-							Vector3List value = curveBaseEle.ToVector3List(vector2List);
+							Vector3List value = curveBaseEle.CreatePointList(vector2List);
 							if (i > 0 && value.Count > 0)
 							{
 								// Drops the first point of each later part, because it repeats the
@@ -1070,25 +1073,25 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 							double num2 = curveBaseEle.StartX + 0.5 * curveBaseEle.GetElemLenght();
 							Vector2List vector2List2 = CurveBaseEle.ClippSpline(curveBaseEle.StartX, num2, splineList);
 							Vector2List vector2List3 = CurveBaseEle.ClippSpline(num2, curveBaseEle.EndX, splineList);
-							vector3List2.AddRange(curveBaseEle.ToVector3List(vector2List2));
-							vector3List.AddRange(curveBaseEle.ToVector3List(vector2List3));
+							vector3List2.AddRange(curveBaseEle.CreatePointList(vector2List2));
+							vector3List.AddRange(curveBaseEle.CreatePointList(vector2List3));
 						}
 						else if (i == last)
 						{
 							double num3 = curveBaseEle.StartX + 0.5 * curveBaseEle.GetElemLenght();
 							Vector2List vector2List4 = CurveBaseEle.ClippSpline(curveBaseEle.StartX, num3, splineList);
 							Vector2List vector2List5 = CurveBaseEle.ClippSpline(num3, curveBaseEle.EndX, splineList);
-							Vector3List value2 = curveBaseEle.ToVector3List(vector2List4);
+							Vector3List value2 = curveBaseEle.CreatePointList(vector2List4);
 							if (value2.Count > 0)
 							{
 								value2.RemoveAt(0);
 							}
 							vector3List.AddRange(value2);
-							vector3List3.AddRange(curveBaseEle.ToVector3List(vector2List5));
+							vector3List3.AddRange(curveBaseEle.CreatePointList(vector2List5));
 						}
 						else
 						{
-							Vector3List value3 = curveBaseEle.ToVector3List(vector2List);
+							Vector3List value3 = curveBaseEle.CreatePointList(vector2List);
 							if (value3.Count > 0)
 							{
 								value3.RemoveAt(0);
@@ -1194,7 +1197,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					Line2 line2 = new Line2(vector.x, vector.y, vector2.x, vector2.y);
 					if (line2.Length > 0.0001)
 					{
-						StairGeoHelper.MoveParallel(line2, -Distance);
+						ab.UsefulFormulas.MoveParallel(line2, -Distance);
 						line2List.Add(line2);
 					}
 				}
@@ -1246,7 +1249,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, "GetPolygonInDistanceTo", ex, LoggingType.Exception);
+				Logging.Log(this, "GetPolygonInDistanceTo", ex, LoggingType.ExceptionCaught);
 			}
 			return null;
 		}
@@ -1267,15 +1270,15 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			{
 				return false;
 			}
-			Vector2List vector2List = StairGeoHelper.PolyCleanUp(2, poly.Points, 0.02);
+			Vector2List vector2List = ab.UsefulFormulas.PolyCleanUp(2, poly.Points, 0.02);
 			if (vector2List == null)
 			{
 				return false;
 			}
-			BezierLineCollection bezierLines = new BezierLineCollection();
+			Line2DlCollection bezierLines = new Line2DlCollection();
 			for (int i = 1; i < vector2List.Count; i++)
 			{
-				BezierLine bezierLine = new BezierLine(vector2List[i - 1], vector2List[i]);
+				Line2Dl bezierLine = new Line2Dl(vector2List[i - 1], vector2List[i]);
 				bezierLines.Add(bezierLine);
 			}
 			if (curve.InitElements(bezierLines.Count))
@@ -1315,15 +1318,15 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				{
 					return null;
 				}
-				Vector2List vector2List = StairGeoHelper.PolyCleanUp(2, poly.Points, 1E-08);
+				Vector2List vector2List = ab.UsefulFormulas.PolyCleanUp(2, poly.Points, 1E-08);
 				if (vector2List == null)
 				{
 					return null;
 				}
-				BezierLineCollection bezierLines = new BezierLineCollection();
+				Line2DlCollection bezierLines = new Line2DlCollection();
 				for (int i = 1; i < vector2List.Count; i++)
 				{
-					BezierLine bezierLine = new BezierLine(vector2List[i - 1], vector2List[i]);
+					Line2Dl bezierLine = new Line2Dl(vector2List[i - 1], vector2List[i]);
 					bezierLines.Add(bezierLine);
 				}
 				if (StairCurve.HasCrossing(bezierLines))
@@ -1395,15 +1398,15 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				{
 					return false;
 				}
-				Vector2List vector2List = StairGeoHelper.PolyCleanUp(2, poly.Points, 1E-08);
+				Vector2List vector2List = ab.UsefulFormulas.PolyCleanUp(2, poly.Points, 1E-08);
 				if (vector2List == null)
 				{
 					return false;
 				}
-				BezierLineCollection bezierLines = new BezierLineCollection();
+				Line2DlCollection bezierLines = new Line2DlCollection();
 				for (int i = 1; i < vector2List.Count; i++)
 				{
-					BezierLine bezierLine = new BezierLine(vector2List[i - 1], vector2List[i]);
+					Line2Dl bezierLine = new Line2Dl(vector2List[i - 1], vector2List[i]);
 					bezierLines.Add(bezierLine);
 				}
 				if (bezierLines.Count <= 0)
@@ -1445,12 +1448,12 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				{
 					return false;
 				}
-				BezierLineCollection connectLines = new BezierLineCollection();
+				Line2DlCollection connectLines = new Line2DlCollection();
 				for (int k = 1; k < arcElementColl.Count; k++)
 				{
-					BezierLine bezierLine2 = null;
-					BezierEle startLine = arcElementColl[k - 1] as BezierEle;
-					BezierEle endLine = arcElementColl[k] as BezierEle;
+					Line2Dl bezierLine2 = null;
+					ab.ArcCurveEle startLine = arcElementColl[k - 1] as ab.ArcCurveEle;
+					ab.ArcCurveEle endLine = arcElementColl[k] as ab.ArcCurveEle;
 					if (RSE.ConnectLines(startLine, endLine, out bezierLine2))
 					{
 						connectLines.Add(bezierLine2);
@@ -1459,7 +1462,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				if (RSE.InitElements(2 * bezierLines.Count + 1))
 				{
 					int num2 = 0;
-					if (RSE.StartElement(this.mProps.AngleOnStarting, (BezierEle)arcElementColl[0]))
+					if (RSE.StartElement(this.mProps.AngleOnStarting, (ab.ArcCurveEle)arcElementColl[0]))
 					{
 						num2++;
 					}
@@ -1469,8 +1472,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					}
 					for (int l = 0; l < connectLines.Count - 1; l++)
 					{
-						BezierLine bezierLine3 = connectLines[l];
-						BezierLine bezierLine4 = connectLines[l + 1];
+						Line2Dl bezierLine3 = connectLines[l];
+						Line2Dl bezierLine4 = connectLines[l + 1];
 						if (bezierLine3.mActive && bezierLine4.mActive)
 						{
 							if (RSE.SetArc(num2, connectLines[l], connectLines[l + 1]))
@@ -1482,15 +1485,15 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						{
 							// If a connecting line was disabled, the plain offset segment takes
 							// its place, so an arc can still be tried at that corner.
-							BezierLine aLine = new BezierLine(bezierLines[l]);
-							BezierLine aLine2 = new BezierLine(bezierLines[l + 1]);
+							Line2Dl aLine = new Line2Dl(bezierLines[l]);
+							Line2Dl aLine2 = new Line2Dl(bezierLines[l + 1]);
 							if (bezierLine3.mActive)
 							{
-								aLine = new BezierLine(connectLines[l]);
+								aLine = new Line2Dl(connectLines[l]);
 							}
 							if (bezierLine4.mActive)
 							{
-								aLine2 = new BezierLine(connectLines[l + 1]);
+								aLine2 = new Line2Dl(connectLines[l + 1]);
 							}
 							if (RSE.FitsArc(aLine, aLine2) && RSE.SetArc(num2, aLine, aLine2))
 							{
@@ -1503,7 +1506,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						}
 					}
 					int count = arcElementColl.Count;
-					if (RSE.EndElement(num2, this.mProps.AngleOnEnd, arcElementColl[count - 1] as BezierEle))
+					if (RSE.EndElement(num2, this.mProps.AngleOnEnd, arcElementColl[count - 1] as ab.ArcCurveEle))
 					{
 						num2++;
 					}
@@ -2029,7 +2032,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					// underside offset instead of at a full going.
 					if (this.mFlightEndTyp == eFlightEndTyp.eHorizCut)
 					{
-						double bottomEdgeOffset = ArcPit.GetBottomEdgeOffset(true, this.mProps.StepHeight, this.mProps.Going, this.mProps.FlightpanelThickness);
+						double bottomEdgeOffset = StraightFlight.GetBottomEdgeOffset(true, this.mProps.StepHeight, this.mProps.Going, this.mProps.FlightpanelThickness);
 						num2 = this.mProps.Going;
 						num3 = 0;
 						if (Curve.Stairs.Count > 1)
@@ -2134,7 +2137,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					Line2 aline2 = new Line2(dq.GoingLine.p2.x, 0.0, dq.GoingLine.p2.x, 1.0);
 					Vector2 vector6 = spline[l];
 					Vector2 vector7 = spline[l + 1];
-					Vector2 vector8 = StairCurve.IntersectLines(new Line2(vector6, vector7), aline, 1E-12);
+					Vector2 vector8 = StairCurve.GetIntersection(new Line2(vector6, vector7), aline, 1E-12);
 					if (vector8 != null)
 					{
 						vector8.Tag = dq.StepReference;
@@ -2167,7 +2170,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					}
 					vector6 = spline[num7 - 1];
 					vector7 = spline[num7];
-					Vector2 vector9 = StairCurve.IntersectLines(new Line2(vector6, vector7), aline2, 1E-12);
+					Vector2 vector9 = StairCurve.GetIntersection(new Line2(vector6, vector7), aline2, 1E-12);
 					if (vector9 != null)
 					{
 						vector9.Tag = dq.StepReference;
@@ -2259,7 +2262,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, "GetBorderPoly", ex, LoggingType.Exception);
+				Logging.Log(this, "GetBorderPoly", ex, LoggingType.ExceptionCaught);
 			}
 			return null;
 		}

@@ -10,7 +10,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using BBox3 = Torvolio.CyMath.Geo3D.BBox3;
 
 namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid

@@ -1,12 +1,11 @@
-using System;using System.Runtime.Serialization;
+using System; using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Elements.Grids;
 using Torvolio.CaltaRa.Elements.Surfaces;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore;
-using Torvolio.CaltaRa.Points;
 using Torvolio.CyCore.Grids;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyMath;using Torvolio.CyMath.Util;
+using Torvolio.CyMath; using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;

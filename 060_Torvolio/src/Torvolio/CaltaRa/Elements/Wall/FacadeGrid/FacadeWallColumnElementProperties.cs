@@ -1,4 +1,4 @@
-using System;using System.Linq;
+using System; using System.Linq;
 using System.Runtime.Serialization;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI.Base;

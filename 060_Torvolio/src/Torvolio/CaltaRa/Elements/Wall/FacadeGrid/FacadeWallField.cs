@@ -2,7 +2,7 @@ using System;
 using System.Runtime.Serialization;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyMath;using Torvolio.CyMath.Util;
+using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;

@@ -1,19 +1,14 @@
 using System;
 using Torvolio.CaltaRa.Elements.Grids;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Loads;
-using Torvolio.CaltaRa.Objects;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Grids;
 using Torvolio.CyCore.Undo;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Base.CyPropertyGrid;
-using Torvolio.CyGUI.DlgElements;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Resources;
 

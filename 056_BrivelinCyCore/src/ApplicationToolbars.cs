@@ -1,0 +1,19 @@
+using System;
+
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// The main window's toolbars a plug-in can add tools to.
+	/// </summary>
+	public enum ApplicationToolbars
+	{
+		Window,
+		SimplePlugIn,
+		Standard,
+		StandardTools,
+		Taskbar,
+		ToolBar3G,
+		View,
+		View3D,
+	}
+}

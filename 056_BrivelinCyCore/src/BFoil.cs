@@ -1,0 +1,327 @@
+using System;
+using System.Runtime.Serialization;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.PrilaZo;
+
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// A foil: a named layer of a document on its own working plane that holds the objects drawn
+	/// on it. Changes to several of its objects are bracketed by Initialize*/Finalize* calls: the
+	/// first disables the view managers, the second lets the objects finish, adds them to the open
+	/// undo entry, sends the events and enables the view managers again.
+	/// </summary>
+	[Serializable]
+	public class BFoil : BGroup
+	{
+		private string foilName;
+		private WorkingPlane workingPlane;
+		private bool isSelectable;
+		[NonSerialized]
+		private bool modified;
+
+		public BFoil(Document doc, string name, WorkingPlane workingPlane)
+			: this(doc, name, workingPlane, true)
+		{
+		}
+
+		public BFoil(Document doc, string name, WorkingPlane workingPlane, bool selectable)
+			: base(doc)
+		{
+			this.foilName = name;
+			this.workingPlane = workingPlane ?? new WorkingPlane(name);
+			this.isSelectable = selectable;
+		}
+
+		public BFoil(BFoil source)
+			: base(source)
+		{
+			this.foilName = source.foilName;
+			this.workingPlane = new WorkingPlane(source.workingPlane);
+			this.isSelectable = source.isSelectable;
+		}
+
+		protected BFoil(SerializationInfo info, StreamingContext context)
+			: base(info, context)
+		{
+			this.foilName = info.GetString("FoilName");
+			this.workingPlane = (WorkingPlane)info.GetValue("WorkingPlane", typeof(WorkingPlane));
+			this.isSelectable = info.GetBoolean("IsSelectable");
+		}
+
+		#region properties
+
+		public override string Name
+		{
+			get { return this.foilName; }
+			set { this.foilName = value; }
+		}
+
+		public WorkingPlane WorkingPlane
+		{
+			get { return this.workingPlane; }
+			set { this.workingPlane = value; }
+		}
+
+		/// <summary>
+		/// False for internal foils whose objects the user can't pick.
+		/// </summary>
+		public bool IsSelectable
+		{
+			get { return this.isSelectable; }
+			set { this.isSelectable = value; }
+		}
+
+		/// <summary>
+		/// Set when an object of the foil changed since the foil was last saved.
+		/// </summary>
+		public bool Modified
+		{
+			get { return this.modified; }
+			set
+			{
+				this.modified = value;
+				if (value && this.Document != null)
+				{
+					this.Document.SetDirtyFlag(true);
+				}
+			}
+		}
+
+		#endregion
+
+		#region methods
+
+		public override void AddBaseObject(BaseObject baseObject)
+		{
+			base.AddBaseObject(baseObject);
+			baseObject.Foil = this;
+			if (baseObject.Document == null)
+			{
+				baseObject.Document = this.Document;
+			}
+		}
+
+		public override void RemoveBaseObject(BaseObject baseObject)
+		{
+			base.RemoveBaseObject(baseObject);
+			if (baseObject.Foil == this)
+			{
+				baseObject.Foil = null;
+			}
+		}
+
+		/// <summary>
+		/// The height at which an object dropped at (x, y) stands: the foil's level.
+		/// </summary>
+		public virtual double GetDropLevel(double x, double y, bool bottom)
+		{
+			return this.workingPlane.PlanePoint.z;
+		}
+
+		public virtual double GetDropLevel(double x, double y)
+		{
+			return this.GetDropLevel(x, y, true);
+		}
+
+		/// <summary>
+		/// Called when the foil becomes the active foil.
+		/// </summary>
+		public virtual void OnActivation()
+		{
+		}
+
+		/// <summary>
+		/// Called when a custom view was created for this foil.
+		/// </summary>
+		public virtual void OnCustomViewCreation(IView view)
+		{
+		}
+
+		public override void OnDeserialization(object sender)
+		{
+			base.OnDeserialization(sender);
+			foreach (IBaseObject member in this.BaseObjectList)
+			{
+				BaseObject baseObject = member as BaseObject;
+				if (baseObject != null)
+				{
+					baseObject.Foil = this;
+				}
+			}
+		}
+
+		public override string GetTypeName(TypeNameCase nameCase)
+		{
+			return nameCase == TypeNameCase.Plural ? ResourceHelper.GetString("BFoil.Plural") : ResourceHelper.GetString("BFoil.Singular");
+		}
+
+		public override void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			base.GetObjectData(info, context);
+			info.AddValue("FoilName", this.foilName);
+			info.AddValue("WorkingPlane", this.workingPlane);
+			info.AddValue("IsSelectable", this.isSelectable);
+		}
+
+		#endregion
+
+		#region update brackets
+
+		/// <summary>
+		/// Disables the document's view managers (collecting the updates) and remembers whether it did.
+		/// </summary>
+		protected FoilUpdateResult BeginUpdate(BaseObjectCollList objects)
+		{
+			bool disabled = this.Document != null && this.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+			return new FoilUpdateResult(disabled, objects != null ? objects.Count : 0);
+		}
+
+		/// <summary>
+		/// Enables the view managers again if the matching Initialize* call disabled them.
+		/// </summary>
+		protected void EndUpdate(FoilUpdateResult initializeResult)
+		{
+			this.Modified = true;
+			if (initializeResult != null && initializeResult.EnableAllViewMans && this.Document != null)
+			{
+				this.Document.EnableAllViewMans(true);
+			}
+		}
+
+		public virtual FoilUpdateResult InitializeInsert(BaseObjectCollList objects)
+		{
+			return this.BeginUpdate(objects);
+		}
+
+		/// <summary>
+		/// Lets each inserted object finish, adds it to the open undo entry (CreateItem) and tells
+		/// the document.
+		/// </summary>
+		public virtual void FinalizeInsert(BaseObjectCollList objects, Document.UndoMode undoMode, FoilUpdateResult initializeResult)
+		{
+			foreach (IBaseObject item in objects)
+			{
+				BaseObject baseObject = item as BaseObject;
+				if (baseObject == null)
+				{
+					continue;
+				}
+
+				baseObject.FinalizeInsert(true);
+				if (undoMode == Document.UndoMode.CreateItem && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
+				{
+					this.Document.DocUndoManager.AddElement(baseObject);
+				}
+
+				baseObject.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectDocInserted, this.Document);
+			}
+
+			this.EndUpdate(initializeResult);
+		}
+
+		public virtual FoilUpdateResult InitializeRemove(BaseObjectCollList objects, Document.UndoMode undoMode)
+		{
+			return this.BeginUpdate(objects);
+		}
+
+		public virtual void FinalizeRemove(BaseObjectCollList objects, FoilUpdateResult initializeResult)
+		{
+			foreach (IBaseObject item in objects)
+			{
+				BaseObject baseObject = item as BaseObject;
+				if (baseObject != null)
+				{
+					baseObject.FinalizeRemove(true, this);
+				}
+			}
+
+			this.EndUpdate(initializeResult);
+		}
+
+		public virtual FoilUpdateResult InitializeTransform(BaseObjectCollList objects, Document.UndoMode undoMode)
+		{
+			return this.BeginUpdate(objects);
+		}
+
+		/// <summary>
+		/// Tells each transformed object of this foil (eventDescription with eventData) and enables the views.
+		/// </summary>
+		public virtual void FinalizeTransform(BaseObjectCollList objects, BaseObjectEventDescription eventDescription, object eventData, FoilUpdateResult initializeResult)
+		{
+			foreach (IBaseObject item in objects)
+			{
+				BaseObject baseObject = item as BaseObject;
+				if (baseObject != null && baseObject.Foil == this)
+				{
+					baseObject.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectFinalizedTransform, eventData);
+				}
+			}
+
+			this.EndUpdate(initializeResult);
+		}
+
+		public virtual FoilUpdateResult InitializeResize(BaseObjectCollList objects, Document.UndoMode undoMode)
+		{
+			return this.InitializeTransform(objects, undoMode);
+		}
+
+		public virtual void FinalizeResize(BaseObjectCollList objects, BaseObjectEventDescription eventDescription, object eventData, FoilUpdateResult initializeResult)
+		{
+			this.FinalizeTransform(objects, eventDescription, eventData, initializeResult);
+		}
+
+		public virtual FoilUpdateResult InitializeReshape(BaseObjectCollList objects, Document.UndoMode undoMode)
+		{
+			return this.InitializeTransform(objects, undoMode);
+		}
+
+		public virtual void FinalizeReshape(BaseObjectCollList objects, BaseObjectEventDescription eventDescription, object eventData, FoilUpdateResult initializeResult)
+		{
+			this.FinalizeTransform(objects, eventDescription, eventData, initializeResult);
+		}
+
+		public virtual FoilUpdateResult InitializeUpdate(BaseObjectCollList objects, string undoText, bool addUndoTypeText)
+		{
+			return this.BeginUpdate(objects);
+		}
+
+		public virtual void FinalizeUpdate(BaseObjectCollList objects, FoilUpdateResult initializeResult)
+		{
+			foreach (IBaseObject item in objects)
+			{
+				BaseObject baseObject = item as BaseObject;
+				if (baseObject != null && baseObject.Foil == this)
+				{
+					baseObject.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectFinalizedUpdate, null);
+				}
+			}
+
+			this.EndUpdate(initializeResult);
+		}
+
+		public virtual FoilUpdateResult InitializeUndoReplaceObjects()
+		{
+			return this.BeginUpdate(this.BaseObjectList);
+		}
+
+		public virtual void FinalizeUndoReplaceObjects(FoilUpdateResult initializeResult)
+		{
+			this.EndUpdate(initializeResult);
+		}
+
+		public virtual FoilUpdateResult InitializeMutationUpdate(BaseObjectCollList objects)
+		{
+			return this.BeginUpdate(objects);
+		}
+
+		public virtual void FinalizeMutationUpdate(BaseObjectCollList objects, FoilUpdateResult initializeResult)
+		{
+			this.FinalizeUpdate(objects, initializeResult);
+		}
+
+		#endregion
+	}
+}

@@ -1,0 +1,46 @@
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// What happened to a base object (<see cref="BaseObjectEventArgs.Description"/>).
+	/// </summary>
+	public enum BaseObjectEventDescription
+	{
+		None,
+		Created,
+		Added,
+		Inserted,
+		Removed,
+		Deleted,
+		DeletedObjectAfter,
+		Changed,
+		Modified,
+		Moved,
+		Rotated,
+		Mirrored,
+		Scaled,
+		Transformed,
+		Reshaped,
+		GeometryChanged,
+		MaterialUpdated,
+		ChildElementModified,
+		BelongingElementRemoved,
+		ASSOCIATED_CHANGED,
+		ObjectChanged,
+		ObjectUpdated,
+		ObjectDeleted,
+		ObjectDocInserted,
+		ObjectDocRemoved,
+		ObjectUndoInserted,
+		ObjectUndoRemoved,
+		ObjectUndoChanged,
+		ObjectMoved,
+		ObjectRotated,
+		ObjectMirrored,
+		ObjectResized,
+		ObjectTransformed,
+		ObjectFinalizedTransform,
+		ObjectFinalizedUpdate,
+		ObjectMaterialDropped,
+		ObjectUndoMaterialDropped,
+	}
+}

@@ -1,0 +1,4 @@
+namespace Torvolio.CyCore
+{
+	public delegate void BaseObjectEventHandler(object sender, BaseObjectEventArgs eventArgs);
+}

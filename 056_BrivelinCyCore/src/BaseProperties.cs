@@ -1,0 +1,141 @@
+using System;
+using System.Runtime.Serialization;
+using Torvolio.CyGUI.Base;
+
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// The dialog data that describes a kind of base object (its type and sub type): the defaults
+	/// new objects of that kind are made with and the properties an object holds. Plug-ins register
+	/// one instance per kind with the host; subscribers of <see cref="AddingDialogPages"/> add their
+	/// own pages to every properties dialog.
+	/// </summary>
+	[Serializable]
+	public abstract class BaseProperties : CyDialogData
+	{
+		/// <summary>
+		/// Raised when a properties object adds its dialog pages.
+		/// </summary>
+		public static event AddDialogPagesEventHandler AddingDialogPages;
+
+		/// <summary>
+		/// Raised after a properties object added its dialog pages (and those of <see cref="AddingDialogPages"/>).
+		/// </summary>
+		public static event AddDialogPagesEventHandler AddedDialogPages;
+
+		private Type baseObjectType;
+		protected int subType;
+		protected string objectName;
+
+		protected BaseProperties(Type baseObjectType, int subType)
+		{
+			this.baseObjectType = baseObjectType;
+			this.subType = subType;
+			this.objectName = string.Empty;
+		}
+
+		protected BaseProperties(BaseProperties source)
+			: base(source)
+		{
+			this.baseObjectType = source.baseObjectType;
+			this.subType = source.subType;
+			this.objectName = source.objectName;
+		}
+
+		protected BaseProperties(SerializationInfo info, StreamingContext context)
+			: base(info, context)
+		{
+			string typeName = info.GetString("BaseObjectType");
+			this.baseObjectType = typeName != null ? Type.GetType(typeName, false) : null;
+			this.subType = info.GetInt32("SubType");
+			this.objectName = info.GetString("ObjectName");
+		}
+
+		/// <summary>
+		/// The kind of base object the properties are for.
+		/// </summary>
+		public Type BaseObjectType
+		{
+			get { return this.baseObjectType; }
+		}
+
+		public int SubType
+		{
+			get { return this.subType; }
+		}
+
+		/// <summary>
+		/// The sub type of the kind of base object (the same as <see cref="SubType"/>).
+		/// </summary>
+		public int BaseObjectSubType
+		{
+			get { return this.subType; }
+		}
+
+		/// <summary>
+		/// The name that tells the kind of base object apart from all others (the full name of its
+		/// class); the user's materials of a kind are kept under it.
+		/// </summary>
+		public string UniqueTypeDescription
+		{
+			get { return this.baseObjectType != null ? this.baseObjectType.FullName : this.GetType().FullName; }
+		}
+
+		/// <summary>
+		/// The name the user gave the object (shown in lists and the project tree).
+		/// </summary>
+		public virtual string ObjectName
+		{
+			get { return this.objectName; }
+			set { this.objectName = value ?? string.Empty; }
+		}
+
+		/// <summary>
+		/// Sends the pages event to the subscribers of <see cref="AddingDialogPages"/>.
+		/// </summary>
+		protected void FireAddingDialogPages(AddDialogPagesEventArgs eventArgs)
+		{
+			if (AddingDialogPages != null)
+			{
+				AddingDialogPages(this, eventArgs);
+			}
+		}
+
+		/// <summary>
+		/// Sends the pages event to the subscribers of <see cref="AddedDialogPages"/>.
+		/// </summary>
+		protected void FireAddedDialogPages(AddDialogPagesEventArgs eventArgs)
+		{
+			if (AddedDialogPages != null)
+			{
+				AddedDialogPages(this, eventArgs);
+			}
+		}
+
+		/// <summary>
+		/// Called after loading, when the properties can find the objects they refer to again.
+		/// </summary>
+		public virtual void OnReconstructReferences()
+		{
+		}
+
+		public override void CopyValuesTo(CyDialogData destination)
+		{
+			BaseProperties target = destination as BaseProperties;
+			if (target != null)
+			{
+				target.baseObjectType = this.baseObjectType;
+				target.subType = this.subType;
+				target.objectName = this.objectName;
+			}
+		}
+
+		public override void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			base.GetObjectData(info, context);
+			info.AddValue("BaseObjectType", this.baseObjectType != null ? this.baseObjectType.AssemblyQualifiedName : null);
+			info.AddValue("SubType", this.subType);
+			info.AddValue("ObjectName", this.objectName);
+		}
+	}
+}

@@ -1,0 +1,68 @@
+using System;
+
+namespace Torvolio.CyCore.Collections
+{
+	/// <summary>
+	/// The visibility of the sub types of one kind of base object (one flag per sub type).
+	/// </summary>
+	[Serializable]
+	public class VisibilitySubType : ICloneable
+	{
+		private readonly Type baseObjectType;
+		private readonly bool[] flags;
+
+		public VisibilitySubType(Type baseObjectType, int subTypeCount)
+		{
+			this.baseObjectType = baseObjectType;
+			this.flags = new bool[subTypeCount];
+		}
+
+		public VisibilitySubType(VisibilitySubType source)
+		{
+			this.baseObjectType = source.baseObjectType;
+			this.flags = (bool[])source.flags.Clone();
+		}
+
+		public Type BaseObjectType
+		{
+			get { return this.baseObjectType; }
+		}
+
+		/// <summary>
+		/// The flag of each sub type: true for visible.
+		/// </summary>
+		public bool[] Flags
+		{
+			get { return this.flags; }
+		}
+
+		public void SelectAll()
+		{
+			for (int i = 0; i < this.flags.Length; i++)
+			{
+				this.flags[i] = true;
+			}
+		}
+
+		public void SelectNone()
+		{
+			for (int i = 0; i < this.flags.Length; i++)
+			{
+				this.flags[i] = false;
+			}
+		}
+
+		public void SelectionInvert()
+		{
+			for (int i = 0; i < this.flags.Length; i++)
+			{
+				this.flags[i] = !this.flags[i];
+			}
+		}
+
+		public object Clone()
+		{
+			return new VisibilitySubType(this);
+		}
+	}
+}

@@ -1,0 +1,16 @@
+using System;
+
+namespace Torvolio.CyCore.Cursors
+{
+	/// <summary>
+	/// What a cursor draws in 3D views.
+	/// </summary>
+	[Flags]
+	public enum CursorDrawingFlags
+	{
+		None = 0,
+		DrawCursor3D = 1 << 0,
+		DrawCrosswire3D = 1 << 1,
+		FillFaces3D = 1 << 2,
+	}
+}

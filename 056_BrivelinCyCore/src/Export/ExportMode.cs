@@ -1,0 +1,11 @@
+namespace Torvolio.CyCore.Export
+{
+	/// <summary>
+	/// How a report is put out: printed, or opened in the report designer.
+	/// </summary>
+	public enum ExportMode
+	{
+		Printer,
+		Designer,
+	}
+}

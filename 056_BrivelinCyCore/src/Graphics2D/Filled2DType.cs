@@ -1,0 +1,14 @@
+namespace Torvolio.CyCore.Graphics2D
+{
+	/// <summary>
+	/// The kind of shape a filled 2D object (<see cref="Filled2DProperties"/>) describes.
+	/// </summary>
+	public enum Filled2DType
+	{
+		Poly,
+		Rectangle,
+		Circle,
+		Ellipse,
+		Pie
+	}
+}

@@ -1,0 +1,28 @@
+using System;
+
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// The common face of every object a document holds: its identity, document, foil and selection state.
+	/// </summary>
+	public interface IBaseObject : ICloneable
+	{
+		Guid ObjectGuid { get; }
+
+		Document Document { get; }
+
+		BFoil Foil { get; }
+
+		bool IsSelected { get; set; }
+
+		int DrawingPriority { get; set; }
+
+		object Tag { get; set; }
+
+		BGroup Group { get; set; }
+
+		bool IsMutableBy(Modifications modification);
+
+		Torvolio.CyMath.Geo2D.Poly2 GetPoly2D(ViewMan2D viewMan);
+	}
+}

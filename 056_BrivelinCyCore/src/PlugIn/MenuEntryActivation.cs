@@ -1,0 +1,13 @@
+namespace Torvolio.CyCore.PlugIn
+{
+	/// <summary>
+	/// When a <see cref="PlugInMenuEntry"/> is enabled.
+	/// </summary>
+	public enum MenuEntryActivation
+	{
+		/// <summary>enabled while a document is open</summary>
+		None,
+		/// <summary>enabled also without a document</summary>
+		Active
+	}
+}

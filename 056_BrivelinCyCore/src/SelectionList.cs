@@ -1,0 +1,367 @@
+using System;
+using System.Collections;
+using Torvolio.CyMath;
+
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// Enumerates the elements of a <see cref="SelectionList"/>.
+	/// </summary>
+	public interface ISelectionEnumerator : IEnumerator
+	{
+		new Selection Current { get; }
+	}
+
+	/// <summary>
+	/// The objects to select (<see cref="Document.SelectObjects"/>), with where they were picked. With <see cref="IsUnique"/> set, an element is held only once.
+	/// </summary>
+	[Serializable]
+	public class SelectionList : IList, ICollection, IEnumerable, ICloneable
+	{
+		private Selection[] items;
+		private int count;
+		private bool isUnique;
+		private bool isReadOnly;
+		[NonSerialized]
+		private int version;
+		[NonSerialized]
+		private object tag;
+
+		private Vector3 bangPoint;
+		[NonSerialized]
+		private IViewMap viewMap;
+
+		public SelectionList() : this(16) { }
+
+		/// <summary>
+		/// The point (world coordinates) where the user picked the selection, null when it was not picked.
+		/// </summary>
+		public Vector3 BangPoint
+		{
+			get { return this.bangPoint; }
+			set { this.bangPoint = value; }
+		}
+
+		/// <summary>
+		/// The view map the selection was picked in, null when it was not picked in a view.
+		/// </summary>
+		public IViewMap ViewMap
+		{
+			get { return this.viewMap; }
+			set { this.viewMap = value; }
+		}
+
+		public SelectionList(int capacity)
+		{
+			this.items = new Selection[capacity < 1 ? 1 : capacity];
+		}
+
+		public SelectionList(SelectionList collection) : this(collection != null ? collection.Count : 16)
+		{
+			if (collection != null)
+			{
+				this.isUnique = collection.isUnique;
+				this.AddRange(collection);
+			}
+		}
+
+		/// <summary>
+		/// An empty list for a selection picked at bangPoint in viewMap.
+		/// </summary>
+		public SelectionList(Vector3 bangPoint, IViewMap viewMap) : this(16)
+		{
+			this.bangPoint = bangPoint;
+			this.viewMap = viewMap;
+		}
+
+		public SelectionList(Selection[] array) : this(array != null ? array.Length : 16)
+		{
+			if (array != null)
+			{
+				this.AddRange(array);
+			}
+		}
+
+		public virtual int Capacity
+		{
+			get { return this.items.Length; }
+			set
+			{
+				if (value < this.count) throw new ArgumentOutOfRangeException("Capacity");
+				Selection[] newItems = new Selection[value < 1 ? 1 : value];
+				Array.Copy(this.items, newItems, this.count);
+				this.items = newItems;
+			}
+		}
+
+		public int Count { get { return this.count; } }
+
+		/// <summary>
+		/// Free data a caller keeps with the list (not serialized).
+		/// </summary>
+		public object Tag
+		{
+			get { return this.tag; }
+			set { this.tag = value; }
+		}
+
+		public virtual bool IsFixedSize { get { return this.isReadOnly; } }
+
+		public virtual bool IsReadOnly { get { return this.isReadOnly; } }
+
+		public bool IsSynchronized { get { return false; } }
+
+		public object SyncRoot { get { return this; } }
+
+		/// <summary>
+		/// With true, adding an element that the list already holds throws <see cref="NotSupportedException"/>.
+		/// </summary>
+		public virtual bool IsUnique
+		{
+			get { return this.isUnique; }
+			set
+			{
+				if (value && !this.isUnique)
+				{
+					for (int i = 0; i < this.count; i++)
+					{
+						if (this.IndexOf(this.items[i]) != i) throw new NotSupportedException("The list holds duplicate elements.");
+					}
+				}
+				this.isUnique = value;
+			}
+		}
+
+		public virtual Selection this[int index]
+		{
+			get
+			{
+				this.CheckIndex(index, this.count);
+				return this.items[index];
+			}
+			set
+			{
+				this.CheckWritable();
+				this.CheckIndex(index, this.count);
+				if (this.isUnique && this.IndexOf(value) >= 0 && this.IndexOf(value) != index) throw new NotSupportedException("The list holds this element already.");
+				this.items[index] = value;
+				this.version++;
+			}
+		}
+
+		public virtual int Add(Selection value)
+		{
+			this.CheckWritable();
+			if (this.isUnique && this.IndexOf(value) >= 0) throw new NotSupportedException("The list holds this element already.");
+			this.EnsureCapacity(this.count + 1);
+			this.items[this.count] = value;
+			this.version++;
+			return this.count++;
+		}
+
+		public virtual void AddRange(SelectionList collection)
+		{
+			if (collection == null) throw new ArgumentNullException("collection");
+			Selection[] values = collection.ToArray();
+			foreach (Selection value in values) this.Add(value);
+		}
+
+		public virtual void AddRange(Selection[] array)
+		{
+			if (array == null) throw new ArgumentNullException("array");
+			foreach (Selection value in array) this.Add(value);
+		}
+
+		public virtual void Clear()
+		{
+			this.CheckWritable();
+			Array.Clear(this.items, 0, this.count);
+			this.count = 0;
+			this.version++;
+		}
+
+		public bool Contains(Selection value) { return this.IndexOf(value) >= 0; }
+
+		/// <summary>
+		/// Whether a selection of the given object is in the list.
+		/// </summary>
+		public bool Contains(IBaseObject baseObject)
+		{
+			for (int i = 0; i < this.count; i++)
+			{
+				if (this.items[i] != null && object.Equals(this.items[i].SelectedObject, baseObject)) return true;
+			}
+			return false;
+		}
+
+		public int IndexOf(Selection value)
+		{
+			for (int i = 0; i < this.count; i++)
+			{
+				if (object.Equals(this.items[i], value)) return i;
+			}
+			return -1;
+		}
+
+		public virtual void Insert(int index, Selection value)
+		{
+			this.CheckWritable();
+			this.CheckIndex(index, this.count + 1);
+			if (this.isUnique && this.IndexOf(value) >= 0) throw new NotSupportedException("The list holds this element already.");
+			this.EnsureCapacity(this.count + 1);
+			Array.Copy(this.items, index, this.items, index + 1, this.count - index);
+			this.items[index] = value;
+			this.count++;
+			this.version++;
+		}
+
+		public virtual void Remove(Selection value)
+		{
+			int index = this.IndexOf(value);
+			if (index >= 0) this.RemoveAt(index);
+		}
+
+		public virtual void RemoveAt(int index)
+		{
+			this.CheckWritable();
+			this.CheckIndex(index, this.count);
+			this.count--;
+			Array.Copy(this.items, index + 1, this.items, index, this.count - index);
+			this.items[this.count] = default(Selection);
+			this.version++;
+		}
+
+		public virtual void RemoveRange(int index, int count)
+		{
+			this.CheckWritable();
+			if (index < 0 || count < 0 || index + count > this.count) throw new ArgumentOutOfRangeException("index");
+			Array.Copy(this.items, index + count, this.items, index, this.count - index - count);
+			Array.Clear(this.items, this.count - count, count);
+			this.count -= count;
+			this.version++;
+		}
+
+		public virtual void Reverse()
+		{
+			this.CheckWritable();
+			Array.Reverse(this.items, 0, this.count);
+			this.version++;
+		}
+
+		public virtual void Sort(IComparer comparer)
+		{
+			this.CheckWritable();
+			Array.Sort(this.items, 0, this.count, comparer);
+			this.version++;
+		}
+
+		public virtual void Sort() { this.Sort(null); }
+
+		public Selection[] ToArray()
+		{
+			Selection[] array = new Selection[this.count];
+			Array.Copy(this.items, array, this.count);
+			return array;
+		}
+
+		public void CopyTo(Selection[] array) { this.CopyTo(array, 0); }
+
+		public void CopyTo(Selection[] array, int arrayIndex) { Array.Copy(this.items, 0, array, arrayIndex, this.count); }
+
+		public virtual void TrimToSize() { this.Capacity = this.count; }
+
+		/// <summary>
+		/// A shallow copy: the new list holds the same elements.
+		/// </summary>
+		public virtual object Clone()
+		{
+			SelectionList clone = (SelectionList)this.MemberwiseClone();
+			clone.items = (Selection[])this.items.Clone();
+			clone.isReadOnly = false;
+			return clone;
+		}
+
+		/// <summary>
+		/// A deep copy: elements that can clone themselves are cloned.
+		/// </summary>
+		public virtual SelectionList Copy()
+		{
+			SelectionList copy = (SelectionList)this.Clone();
+			for (int i = 0; i < copy.count; i++)
+			{
+				ICloneable element = (object)copy.items[i] as ICloneable;
+				if (element != null) copy.items[i] = (Selection)element.Clone();
+			}
+			return copy;
+		}
+
+		public static SelectionList ReadOnly(SelectionList collection)
+		{
+			if (collection == null) throw new ArgumentNullException("collection");
+			SelectionList readOnly = (SelectionList)collection.Clone();
+			readOnly.isReadOnly = true;
+			return readOnly;
+		}
+
+		public ISelectionEnumerator GetEnumerator() { return new Enumerator(this); }
+
+		private void EnsureCapacity(int minimum)
+		{
+			if (minimum > this.items.Length) this.Capacity = Math.Max(minimum, this.items.Length * 2);
+		}
+
+		private void CheckIndex(int index, int upper)
+		{
+			if (index < 0 || index >= upper) throw new ArgumentOutOfRangeException("index");
+		}
+
+		private void CheckWritable()
+		{
+			if (this.isReadOnly) throw new NotSupportedException("The list is read-only.");
+		}
+
+		#region IList members
+		object IList.this[int index] { get { return this[index]; } set { this[index] = (Selection)value; } }
+		int IList.Add(object value) { return this.Add((Selection)value); }
+		bool IList.Contains(object value) { return value is Selection && this.Contains((Selection)value); }
+		int IList.IndexOf(object value) { return value is Selection ? this.IndexOf((Selection)value) : -1; }
+		void IList.Insert(int index, object value) { this.Insert(index, (Selection)value); }
+		void IList.Remove(object value) { if (value is Selection) this.Remove((Selection)value); }
+		void ICollection.CopyTo(Array array, int index) { Array.Copy(this.items, 0, array, index, this.count); }
+		IEnumerator IEnumerable.GetEnumerator() { return this.GetEnumerator(); }
+		#endregion
+
+		private sealed class Enumerator : ISelectionEnumerator
+		{
+			private readonly SelectionList list;
+			private readonly int version;
+			private int index;
+
+			internal Enumerator(SelectionList list)
+			{
+				this.list = list;
+				this.version = list.version;
+				this.index = -1;
+			}
+
+			public Selection Current
+			{
+				get
+				{
+					if (this.index < 0 || this.index >= this.list.count) throw new InvalidOperationException();
+					return this.list.items[this.index];
+				}
+			}
+
+			object IEnumerator.Current { get { return this.Current; } }
+
+			public bool MoveNext()
+			{
+				if (this.version != this.list.version) throw new InvalidOperationException("The list was changed.");
+				return ++this.index < this.list.count;
+			}
+
+			public void Reset() { this.index = -1; }
+		}
+	}
+}

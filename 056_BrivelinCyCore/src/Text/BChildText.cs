@@ -1,0 +1,259 @@
+using System;
+using System.Runtime.Serialization;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+
+namespace Torvolio.CyCore.Text
+{
+	/// <summary>
+	/// A text that belongs to another object (its parent: a room, an opening, a measure...). It
+	/// references the parent, and when the parent changes it takes its text, position, angle and
+	/// alignment from it again (when the parent is an <see cref="IChildTextProvider"/>; the
+	/// parent may give several texts, told apart by <see cref="ChildTextIndex"/>).
+	/// </summary>
+	[Serializable]
+	public class BChildText : BText
+	{
+		[NonSerialized]
+		private BaseObject parent;
+		private int childTextIndex;
+		private bool autoText;
+
+		public BChildText(Document doc, BaseObject parentObject, IView view, TextProperties properties,
+			bool autoText, Type baseObjectType)
+			: this(doc, parentObject, view, properties, autoText, baseObjectType, 0, 0)
+		{
+		}
+
+		public BChildText(Document doc, BaseObject parentObject, IView view, TextProperties properties,
+			bool autoText, Type baseObjectType, int subType)
+			: this(doc, parentObject, view, properties, autoText, baseObjectType, subType, 0)
+		{
+		}
+
+		/// <param name="doc">The document.</param>
+		/// <param name="parentObject">The object the text belongs to.</param>
+		/// <param name="view">The view the text is measured for; null for the main window.</param>
+		/// <param name="properties">The text and its font (copied); null for the registered
+		/// defaults of the base object type.</param>
+		/// <param name="autoText">Whether the text is taken from the parent.</param>
+		/// <param name="baseObjectType">The kind of text (whose defaults are used without properties).</param>
+		/// <param name="subType">The sub kind of text.</param>
+		/// <param name="childIndex">Which of the parent's texts this is.</param>
+		public BChildText(Document doc, BaseObject parentObject, IView view, TextProperties properties,
+			bool autoText, Type baseObjectType, int subType, int childIndex)
+			: base(doc, view, false, GetStartPosition(parentObject, childIndex),
+				properties ?? FindDefaultProperties(baseObjectType, subType))
+		{
+			this.childTextIndex = childIndex;
+			this.autoText = autoText;
+			this.Parent = parentObject;
+			this.RebuildText();
+		}
+
+		public BChildText(BChildText source)
+			: base(source)
+		{
+			this.childTextIndex = source.childTextIndex;
+			this.autoText = source.autoText;
+			this.Parent = source.parent;
+		}
+
+		/// <summary>
+		/// A copy that belongs to another parent (e.g. the copy of the parent).
+		/// </summary>
+		public BChildText(BChildText source, BaseObject newParentObject)
+			: base(source)
+		{
+			this.childTextIndex = source.childTextIndex;
+			this.autoText = source.autoText;
+			if (source.parent != null)
+			{
+				this.RemoveReferenceTo(source.parent);
+			}
+			this.Parent = newParentObject;
+		}
+
+		protected BChildText(SerializationInfo info, StreamingContext context)
+			: base(info, context)
+		{
+			this.childTextIndex = info.GetInt32("ChildTextIndex");
+			this.autoText = info.GetBoolean("AutoText");
+		}
+
+		private static Vector3 GetStartPosition(BaseObject parentObject, int childIndex)
+		{
+			IChildTextProvider provider = parentObject as IChildTextProvider;
+			Vector3 position = provider != null ? provider.GetAutoPosition(childIndex) : null;
+			return position != null ? new Vector3(position) : new Vector3();
+		}
+
+		private static TextProperties FindDefaultProperties(Type baseObjectType, int subType)
+		{
+			TextProperties defaults = Application.BaseProps != null ?
+				Application.BaseProps.FindBaseProperties(baseObjectType, subType) as TextProperties : null;
+			return defaults ?? new TextProperties(baseObjectType, subType);
+		}
+
+		#region properties
+
+		/// <summary>
+		/// The object the text belongs to; the text references it.
+		/// </summary>
+		public BaseObject Parent
+		{
+			get { return this.parent; }
+			set
+			{
+				if (this.parent == value)
+				{
+					return;
+				}
+				if (this.parent != null)
+				{
+					this.RemoveReferenceTo(this.parent);
+				}
+				this.parent = value;
+				if (value != null)
+				{
+					this.AddReferenceTo(value);
+				}
+			}
+		}
+
+		/// <summary>
+		/// Which of the parent's texts this is.
+		/// </summary>
+		public int ChildTextIndex
+		{
+			get { return this.childTextIndex; }
+			set { this.childTextIndex = value; }
+		}
+
+		/// <summary>
+		/// Whether the text is taken from the parent.
+		/// </summary>
+		public bool AutoText
+		{
+			get { return this.autoText; }
+			set { this.autoText = value; }
+		}
+
+		#endregion
+
+		#region parent
+
+		/// <summary>
+		/// Takes the text (when it is automatic), the position, the angle and the alignment from
+		/// the parent again.
+		/// </summary>
+		public virtual void RebuildText()
+		{
+			IChildTextProvider provider = this.parent as IChildTextProvider;
+			TextProperties props = this.TextProps;
+			if (provider == null || props == null)
+			{
+				return;
+			}
+
+			if (this.autoText)
+			{
+				props.Text = provider.GetAutoText(this.childTextIndex) ?? string.Empty;
+			}
+			props.Angle = provider.GetAutoAngle(this.childTextIndex);
+			props.TextData.HAlign = provider.GetAutoHAlign(this.childTextIndex);
+			props.TextData.VAlign = provider.GetAutoVAlign(this.childTextIndex);
+			Vector3 position = provider.GetAutoPosition(this.childTextIndex);
+			if (position != null)
+			{
+				this.transformation.MoveTo(position);
+			}
+		}
+
+		/// <summary>
+		/// When the parent changed, the text follows it.
+		/// </summary>
+		protected override void OnBaseObjectNotification(BaseObjectEventArgs eventArgs)
+		{
+			base.OnBaseObjectNotification(eventArgs);
+			if (this.updatingObject || eventArgs == null || eventArgs.Sender != this.parent)
+			{
+				return;
+			}
+
+			switch (eventArgs.Description)
+			{
+				// a parent that goes away leaves the text as it is
+				case BaseObjectEventDescription.Removed:
+				case BaseObjectEventDescription.Deleted:
+				case BaseObjectEventDescription.ObjectDeleted:
+				case BaseObjectEventDescription.ObjectDocRemoved:
+				case BaseObjectEventDescription.ObjectUndoRemoved:
+					break;
+				default:
+					this.updatingObject = true;
+					try
+					{
+						this.RebuildText();
+					}
+					finally
+					{
+						this.updatingObject = false;
+					}
+					break;
+			}
+		}
+
+		/// <summary>
+		/// After loading, the parent is the object the text references.
+		/// </summary>
+		public override void OnReconstructReferences()
+		{
+			base.OnReconstructReferences();
+			this.parent = null;
+			foreach (IBaseObject referenced in this.ReferencedObjects)
+			{
+				BaseObject baseObject = referenced as BaseObject;
+				if (baseObject != null)
+				{
+					this.parent = baseObject;
+					break;
+				}
+			}
+		}
+
+		public override void ExChangeReference(BaseObject removingObject, BaseObject insertingObject)
+		{
+			base.ExChangeReference(removingObject, insertingObject);
+			if (this.parent == removingObject)
+			{
+				this.parent = insertingObject;
+			}
+		}
+
+		#endregion
+
+		#region cloning / serialization
+
+		public override object Clone()
+		{
+			BChildText obj = new BChildText(this);
+			obj.objectGuid = Guid.NewGuid();
+			return obj;
+		}
+
+		public override object CloneUndo()
+		{
+			return new BChildText(this);
+		}
+
+		public override void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			base.GetObjectData(info, context);
+			info.AddValue("ChildTextIndex", this.childTextIndex);
+			info.AddValue("AutoText", this.autoText);
+		}
+
+		#endregion
+	}
+}

@@ -1,0 +1,92 @@
+using System;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyCore.V2D;
+
+namespace Torvolio.CyCore.Tools
+{
+	/// <summary>
+	/// One place the cursor can snap to: its kind, its distance from the cursor, the snapped point
+	/// in view and world coordinates and what was hit (2D object, line, plane, 3D node and face).
+	/// </summary>
+	public class SnapData : IComparable
+	{
+		public enum SnapType
+		{
+			Point,
+			Line,
+			Intersection,
+			DynamicReferenceLine,
+			Plane,
+			Object
+		}
+
+		private readonly double distance;
+		private Vector2 snapPoint;
+		private SnapType type;
+
+		public SnapData(double distance, Vector2 snapPoint, SnapType type)
+		{
+			this.distance = distance;
+			this.snapPoint = snapPoint;
+			this.type = type;
+		}
+
+		/// <summary>
+		/// The distance between the cursor and the snapped point (used to pick the nearest).
+		/// </summary>
+		public double Distance
+		{
+			get { return this.distance; }
+		}
+
+		public SnapType Type
+		{
+			get { return this.type; }
+			set { this.type = value; }
+		}
+
+		/// <summary>
+		/// The snapped point in view (view manager or device) coordinates.
+		/// </summary>
+		public Vector2 SnapPoint
+		{
+			get { return this.snapPoint; }
+			set { this.snapPoint = value; }
+		}
+
+		public Vector3 SnapPointWC { get; set; }
+
+		public Line2 SnapLine { get; set; }
+
+		public Line3 SnapLineWC { get; set; }
+
+		public Plane SnapPlane { get; set; }
+
+		/// <summary>
+		/// The 2D object snapped on, null in 3D views.
+		/// </summary>
+		public V2DObject SnapObject { get; set; }
+
+		/// <summary>
+		/// The scene node snapped on, null in 2D views.
+		/// </summary>
+		public ISceneNode SnapObject3D { get; set; }
+
+		/// <summary>
+		/// The index of the face of <see cref="SnapObject3D"/> that was hit.
+		/// </summary>
+		public int SnapObject3DTriangleID { get; set; }
+
+		/// <summary>
+		/// Orders snap places by their distance from the cursor (nearest first).
+		/// </summary>
+		public int CompareTo(object obj)
+		{
+			SnapData other = obj as SnapData;
+			return other == null ? -1 : this.distance.CompareTo(other.distance);
+		}
+	}
+}

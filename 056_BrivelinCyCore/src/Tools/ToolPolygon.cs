@@ -1,0 +1,112 @@
+using System;
+using System.Windows.Forms;
+using Torvolio.CyCore.Cursors;
+using Cursor = Torvolio.CyCore.Cursors.Cursor;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+
+namespace Torvolio.CyCore.Tools
+{
+	/// <summary>
+	/// A tool that takes the points of a polyline or polygon (<see cref="Poly"/>). The input ends
+	/// with Enter or a double click, or - for a closed kind - with a click on the first point.
+	/// </summary>
+	public class ToolPolygon : Tool
+	{
+		public enum PolyType
+		{
+			Open,
+			Polyline,
+			Polygon,
+			Closed,
+			Concave,
+			Spline
+		}
+
+		protected Poly3 poly;
+		protected PolyType polyType;
+
+		public ToolPolygon(Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, PolyType polyType)
+			: base(doc, foil, undoText, cursor, exclusiveMode)
+		{
+			this.polyType = polyType;
+			this.poly = new Poly3();
+			this.poly.Closed = this.IsClosedType;
+			this.flags |= ToolFlags.DoneByEnter;
+		}
+
+		/// <summary>
+		/// The points taken so far.
+		/// </summary>
+		public Poly3 Poly
+		{
+			get { return this.poly; }
+		}
+
+		public PolyType Type
+		{
+			get { return this.polyType; }
+		}
+
+		/// <summary>
+		/// The first point taken; null before any.
+		/// </summary>
+		public Vector3 StartPoint
+		{
+			get { return this.poly.PointCount > 0 ? this.poly.Points[0] : null; }
+		}
+
+		protected bool IsClosedType
+		{
+			get { return this.polyType == PolyType.Polygon || this.polyType == PolyType.Closed || this.polyType == PolyType.Concave; }
+		}
+
+		/// <summary>
+		/// The fewest points the kind needs: three for a closed kind, two else.
+		/// </summary>
+		protected int MinimumPointCount
+		{
+			get { return this.IsClosedType ? 3 : 2; }
+		}
+
+		public override Result MouseDownResult()
+		{
+			return Result.GoOn;
+		}
+
+		/// <summary>
+		/// Adds the point; a click on the first point closes a closed kind and ends the input.
+		/// </summary>
+		protected override Result TransferPoint(Vector3 point)
+		{
+			base.TransferPoint(point);
+			Vector3 newPoint = new Vector3(this.lastTransferPoint);
+			if (this.IsClosedType && this.poly.PointCount >= this.MinimumPointCount && newPoint.Equals(this.poly.Points[0]))
+			{
+				return Result.Done;
+			}
+
+			this.poly.Points.Add(newPoint);
+			return Result.GoOn;
+		}
+
+		/// <summary>
+		/// Done when enough points were taken, else aborted.
+		/// </summary>
+		public override Result Finish(bool aborted)
+		{
+			if (!aborted && this.poly.PointCount >= this.MinimumPointCount)
+			{
+				this.poly.Closed = this.IsClosedType;
+				return Result.Done;
+			}
+
+			return Result.Abort;
+		}
+
+		public override Result OnDoubleClick(object sender, EventArgs e, IViewMapGeo viewMap)
+		{
+			return this.Finish(false);
+		}
+	}
+}

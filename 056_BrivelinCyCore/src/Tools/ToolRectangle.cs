@@ -1,0 +1,70 @@
+using System;
+using Torvolio.CyCore.Cursors;
+using Cursor = Torvolio.CyCore.Cursors.Cursor;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+
+namespace Torvolio.CyCore.Tools
+{
+	/// <summary>
+	/// A tool that takes the corner points of a rectangle: two opposite corners, or with three
+	/// points a rotated rectangle (first edge, then its width).
+	/// </summary>
+	public class ToolRectangle : Tool
+	{
+		public enum RectType
+		{
+			Unconstrained,
+			Normal,
+			Corners,
+			Rectangle,
+			Rectangle2Point,
+			Rotated,
+			rtCenterSize
+		}
+
+		protected Vector3List points;
+		protected int numberOfPoints;
+		protected RectType rectType;
+
+		public ToolRectangle(Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, RectType rectType)
+			: this(doc, foil, undoText, cursor, exclusiveMode, 2, rectType)
+		{
+		}
+
+		public ToolRectangle(Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, int numberOfPoints, RectType rectType)
+			: base(doc, foil, undoText, cursor, exclusiveMode)
+		{
+			this.points = new Vector3List();
+			this.numberOfPoints = numberOfPoints;
+			this.rectType = rectType;
+		}
+
+		public Vector3List Points
+		{
+			get { return this.points; }
+		}
+
+		public int Count
+		{
+			get { return this.points.Count; }
+		}
+
+		public RectType Type
+		{
+			get { return this.rectType; }
+		}
+
+		public override Result MouseDownResult()
+		{
+			return this.points.Count >= this.numberOfPoints ? Result.Done : Result.GoOn;
+		}
+
+		protected override Result TransferPoint(Vector3 point)
+		{
+			base.TransferPoint(point);
+			this.points.Add(new Vector3(this.lastTransferPoint));
+			return this.MouseDownResult();
+		}
+	}
+}

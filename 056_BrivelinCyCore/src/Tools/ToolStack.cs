@@ -1,0 +1,252 @@
+using System;
+using Torvolio.CyMath;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Windows.Forms;
+using Torvolio.PrilaZo;
+
+namespace Torvolio.CyCore.Tools
+{
+	/// <summary>
+	/// The running tools of a document. The top tool gets the views' mouse and key events; a tool
+	/// that answers other than GoOn is taken off the stack, and the tool under it gets the result
+	/// (a point or an object of a nested point-construction tool) and becomes active again. An
+	/// exclusive tool ends all running tools when it is pushed; a nestable tool runs on top of them.
+	/// </summary>
+	public class ToolStack
+	{
+		private readonly Document document;
+		private readonly List<Tool> tools;
+
+		public ToolStack(Document document)
+		{
+			this.document = document;
+			this.tools = new List<Tool>();
+		}
+
+		public Document Document
+		{
+			get { return this.document; }
+		}
+
+		public bool IsEmpty
+		{
+			get { return this.tools.Count == 0; }
+		}
+
+		public int Count
+		{
+			get { return this.tools.Count; }
+		}
+
+		/// <summary>
+		/// The active tool, null when no tool runs.
+		/// </summary>
+		public Tool Peek()
+		{
+			return this.tools.Count > 0 ? this.tools[this.tools.Count - 1] : null;
+		}
+
+		public void Push(Tool tool)
+		{
+			this.Push(tool, true);
+		}
+
+		/// <summary>
+		/// Starts the tool. With abortExclusive, an exclusive tool first ends all running tools;
+		/// otherwise (and for a nestable tool) the running tool pauses under it.
+		/// </summary>
+		public void Push(Tool tool, bool abortExclusive)
+		{
+			if (tool == null)
+			{
+				throw new BaseArgumentNullException("tool");
+			}
+
+			if (abortExclusive && tool.ExclusivityMode == Tool.ExclusiveMode.Exclusive)
+			{
+				this.AbortAllTools();
+			}
+
+			Tool current = this.Peek();
+			if (current != null)
+			{
+				current.OnDeactivate();
+			}
+
+			this.tools.Add(tool);
+			tool.OnActivate();
+		}
+
+		/// <summary>
+		/// Takes the active tool off the stack; the tool under it gets the result and becomes active.
+		/// </summary>
+		public Tool Pop(Tool.Result result)
+		{
+			Tool tool = this.Peek();
+			if (tool == null)
+			{
+				return null;
+			}
+
+			this.tools.RemoveAt(this.tools.Count - 1);
+			tool.OnDeactivate(result);
+
+			Tool next = this.Peek();
+			if (next != null)
+			{
+				next.OnDataReceived(result);
+				next.OnActivate();
+				// A point construction tool hands its point to the tool it was started from.
+				if (result == Tool.Result.Point && tool.CurrentPoint != null)
+				{
+					next.CurrentTransferPoint = new Vector3(tool.CurrentPoint);
+					this.Handle(next.TransferPoint());
+				}
+			}
+
+			return tool;
+		}
+
+		/// <summary>
+		/// Ends every running tool (top first) as aborted.
+		/// </summary>
+		public void AbortAllTools()
+		{
+			while (this.tools.Count > 0)
+			{
+				Tool tool = this.Peek();
+				try
+				{
+					tool.UpdateAllViews(ViewUpdateReason.ClearCursor);
+					tool.Finish(true);
+				}
+				catch (Exception ex)
+				{
+					Logging.Log(this, ex.StackTrace, LoggingType.Error);
+				}
+
+				this.tools.RemoveAt(this.tools.Count - 1);
+				tool.OnDeactivate(Tool.Result.Abort);
+			}
+		}
+
+		/// <summary>
+		/// Takes the active tool off the stack when its answer ends it.
+		/// </summary>
+		private Tool.Result Handle(Tool.Result result)
+		{
+			if (result != Tool.Result.GoOn && !this.IsEmpty)
+			{
+				this.Pop(result);
+			}
+
+			return result;
+		}
+
+		#region events of the views
+
+		public Tool.Result OnMouseEnter(object sender, EventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnMouseEnter(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnMouseLeave(object sender, EventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnMouseLeave(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnMouseMove(object sender, MouseEventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnMouseMove(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnMouseDown(object sender, MouseEventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnMouseDown(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnMouseUp(sender, e, viewMap, contextMenu)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnMouseWheel(object sender, MouseEventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnMouseWheel(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnDoubleClick(object sender, EventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnDoubleClick(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnKeyDown(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public Tool.Result OnKeyUp(object sender, KeyEventArgs e, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			return tool != null ? this.Handle(tool.OnKeyUp(sender, e, viewMap)) : Tool.Result.GoOn;
+		}
+
+		public void DrawCursor(Graphics graphics, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			if (tool != null)
+			{
+				tool.DrawCursor(graphics, viewMap, null);
+			}
+		}
+
+		public void ReplaceCursor(Graphics graphics, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			if (tool != null)
+			{
+				tool.ReplaceCursor(graphics, viewMap);
+			}
+		}
+
+		public void ClearCursor(Graphics graphics, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			if (tool != null)
+			{
+				tool.ClearCursor(graphics, viewMap);
+			}
+		}
+
+		public void DrawOldCursor(Graphics graphics, IViewMapGeo viewMap)
+		{
+			Tool tool = this.Peek();
+			if (tool != null)
+			{
+				tool.DrawOldCursor(graphics, viewMap);
+			}
+		}
+
+		/// <summary>
+		/// Tells every running tool that the view map's view closed.
+		/// </summary>
+		public void NotifyViewClosed(IViewMap viewMap)
+		{
+			foreach (Tool tool in this.tools.ToArray())
+			{
+				tool.NotifyViewClosed(viewMap);
+			}
+		}
+
+		#endregion
+	}
+}

@@ -1,0 +1,26 @@
+using System;
+
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// Why the views of a document are redrawn (Document.UpdateAllViews).
+	/// </summary>
+	public enum ViewUpdateReason
+	{
+		None,
+		InvalidateView,
+		ClearCursor,
+		Nothing,
+		ReplaceCursor,
+		DrawCursor,
+		DrawOldCursor,
+		ChangeInView,
+		Color,
+		Normal,
+		ObjectManipulation,
+		SelectionChanged,
+		ViewSettings,
+		Wait,
+		reasonAccu,
+	}
+}
