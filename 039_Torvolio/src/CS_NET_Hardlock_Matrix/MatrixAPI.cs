@@ -138,8 +138,8 @@ namespace CS_NET_Hardlock_Matrix
 
         public short Dongle_WriteData(Int32 UserCode, Int64 DataOut, Int16 MaxVar, short DNG_Nummer, short DNG_Port)
         {
-            if ( rt32 ) return Matrix32.Dongle_WriteData(UserCode, DataOut, MaxVar, DNG_Nummer, DNG_Port);
-            else return Matrix64.Dongle_WriteData(UserCode, DataOut, MaxVar, DNG_Nummer, DNG_Port);
+            if ( rt32 ) return Matrix32.Dongle_WriteData(UserCode, ref DataOut, MaxVar, DNG_Nummer, DNG_Port);
+            else return Matrix64.Dongle_WriteData(UserCode, ref DataOut, MaxVar, DNG_Nummer, DNG_Port);
         }
 
         /// <summary>
@@ -147,14 +147,14 @@ namespace CS_NET_Hardlock_Matrix
         /// </summary>
         public short Dongle_WriteDataEx(Int32 UserCode, Int64 DataOut, Int16 Fpos, Int16 MaxVar, short DNG_Nummer, short DNG_Port)
         {
-            if ( rt32 ) return Matrix32.Dongle_WriteDataEx(UserCode, DataOut, Fpos, MaxVar, DNG_Nummer, DNG_Port);
-            else return Matrix64.Dongle_WriteDataEx(UserCode, DataOut, Fpos, MaxVar, DNG_Nummer, DNG_Port);
+            if ( rt32 ) return Matrix32.Dongle_WriteDataEx(UserCode, ref DataOut, Fpos, MaxVar, DNG_Nummer, DNG_Port);
+            else return Matrix64.Dongle_WriteDataEx(UserCode, ref DataOut, Fpos, MaxVar, DNG_Nummer, DNG_Port);
         }
 
         public short Dongle_WriteKey(Int32 UserCode, Int32 KeyData, short DNG_Nummer, short DNG_Port)
         {
-            if ( rt32 ) return Matrix32.Dongle_WriteKey(UserCode, KeyData, DNG_Nummer, DNG_Port);
-            else return Matrix64.Dongle_WriteKey(UserCode, KeyData, DNG_Nummer, DNG_Port);
+            if ( rt32 ) return Matrix32.Dongle_WriteKey(UserCode, ref KeyData, DNG_Nummer, DNG_Port);
+            else return Matrix64.Dongle_WriteKey(UserCode, ref KeyData, DNG_Nummer, DNG_Port);
         }
 
         public Int32 Dongle_ReadSerNr(Int32 UserCode, short DNG_Nummer, short DNG_Port)
@@ -165,14 +165,14 @@ namespace CS_NET_Hardlock_Matrix
 
         public short Dongle_EncryptData(Int32 UserCode, Int32 DataBlock, short DNG_Nummer, short DNG_Port)
         {
-            if ( rt32 ) return Matrix32.Dongle_EncryptData(UserCode, DataBlock, DNG_Nummer, DNG_Port);
-            else return Matrix64.Dongle_EncryptData(UserCode, DataBlock, DNG_Nummer, DNG_Port);
+            if ( rt32 ) return Matrix32.Dongle_EncryptData(UserCode, ref DataBlock, DNG_Nummer, DNG_Port);
+            else return Matrix64.Dongle_EncryptData(UserCode, ref DataBlock, DNG_Nummer, DNG_Port);
         }
 
         public short Dongle_DecryptData(Int32 UserCode, Int32 DataBlock, short DNG_Nummer, short DNG_Port)
         {
-            if ( rt32 ) return Matrix32.Dongle_DecryptData(UserCode, DataBlock, DNG_Nummer, DNG_Port);
-            else return Matrix64.Dongle_DecryptData(UserCode, DataBlock, DNG_Nummer, DNG_Port);
+            if ( rt32 ) return Matrix32.Dongle_DecryptData(UserCode, ref DataBlock, DNG_Nummer, DNG_Port);
+            else return Matrix64.Dongle_DecryptData(UserCode, ref DataBlock, DNG_Nummer, DNG_Port);
         }
 
         // network features
