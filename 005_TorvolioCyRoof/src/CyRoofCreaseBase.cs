@@ -11,7 +11,7 @@ namespace Torvolio.CyRoof
   /// Holds one pitched plane of a roof section: its pitch, position, width and overhang, plus the
   /// surfaces, holes and extern surfaces that belong to it.
   /// </summary>
-  public class CyRoofCreaseBase : IDisposable
+  public partial class CyRoofCreaseBase : IDisposable
   {
     public CyRoofCreaseBase()
     {

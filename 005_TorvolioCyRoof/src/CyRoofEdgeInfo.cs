@@ -47,10 +47,11 @@ namespace Torvolio.CyRoof
     }
 
     /// <summary>
-    /// Write-only; the neighbour edge can be set but is not read back through any property.
+    /// The edge of the neighbour surface that lies on this edge.
     /// </summary>
     public CyRoofEdge NeighbourEdge
     {
+      get{return neighbourEdge;}
       set{neighbourEdge = value;}
     }
 

@@ -9,7 +9,7 @@ namespace Torvolio.CyRoof
   /// <summary>
   /// A roof section along one base line, holding its ordered creases and its openings.
   /// </summary>
-  public class CyRoofSection
+  public partial class CyRoofSection
   {
     /// <summary>
     /// The 3D line is turned into a 2D base line. A null line throws before anything is allocated.

@@ -7,7 +7,7 @@ using Torvolio.CyMath.Geo3D;
 namespace Torvolio.CyRoof
 {
   [DefaultMember("Item")]
-  public class CyRoofSurface:Poly3W
+  public partial class CyRoofSurface:Poly3W
   {
     /// <summary>
     /// A fresh surface has no crease, no parent surface, no holes and no rungs, so IsCurved, IsRung
@@ -32,7 +32,7 @@ namespace Torvolio.CyRoof
     public CyRoofCreaseBase Crease
     {
       get{return mParentCrease;}
-      internal set{mParentCrease = value;}
+      set{mParentCrease = value;}
     }
 
     public Poly3List Holes

@@ -4588,6 +4588,7 @@ namespace evrilix.ListLabel14
                         DefineMasterRow(e.IsDesignMode, true, e.ProgressPercent);
                         break;
                     case LlAutoMasterMode.AsFields:
+                    case LlAutoMasterMode.MultipleLists:
                         DefineMasterRow(e.IsDesignMode, true, e.ProgressPercent);
                         DefineDetailRows(e.IsDesignMode, true, e.ProgressPercent);
                         break;
@@ -4633,11 +4634,11 @@ namespace evrilix.ListLabel14
                 }
             }
 
-            // In AsFields and None modes each call consumes one master record. The record is last
-            // when no next record exists.
+            // In AsFields, None and MultipleLists modes each call consumes one master record. The
+            // record is last when no next record exists.
             if (!e.IsDesignMode)
             {
-                if (AutoMasterMode == LlAutoMasterMode.AsFields || AutoMasterMode == LlAutoMasterMode.None)
+                if (AutoMasterMode == LlAutoMasterMode.AsFields || AutoMasterMode == LlAutoMasterMode.None || AutoMasterMode == LlAutoMasterMode.MultipleLists)
                     e.IsLastRecord = !m_MasterSourceEnumerator.MoveNext();
             }
         }

@@ -8,6 +8,11 @@ namespace evrilix.ListLabel14
 		AsVariables,
 		ParentRecordset,
 		AsFields,
-		None
+		None,
+		/// <summary>
+		/// No master table: every table of the bound source is a list of its own, its rows passed
+		/// as fields (a generic list bound without a data member).
+		/// </summary>
+		MultipleLists
 	}
 }

@@ -5,6 +5,8 @@ namespace evrilix.ListLabel14
 	/// </summary>
 	public enum LlPrintOptionString
 	{
-		Export
+		Export,
+		IssueRanges,
+		PrintDestinationFileName
 	}
 }

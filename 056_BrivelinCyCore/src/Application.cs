@@ -71,6 +71,17 @@ namespace Torvolio.CyCore
 
 		static readonly AppProtectionMan _protMan = new AppProtectionMan();
 
+		/// <summary>The application's own licence component.</summary>
+		internal static readonly A.DP a_ = new A.DP();
+
+		public static Licensing.ILicenseComponent LicenseComponent
+		{
+			get
+			{
+				return a_;
+			}
+		}
+
 		internal static AppProtectionMan ProtectionMan
 		{
 			get
@@ -825,7 +836,7 @@ namespace Torvolio.CyCore
 			RegisterBaseObjectType(groupGuides, typeof(BGuide3D), ResourceHelper.GetString("Guide3D"));
 
 			RegisterBaseObjectType(groupMeasureTools, typeof(BMeasure), ResourceHelper.GetString("Measure"));
-			RegisterBaseObjectType(groupMeasureTools, typeof(BMeasure3D), ResourceHelper.GetString("Measure3D"));
+			RegisterBaseObjectType(groupMeasureTools, typeof(BMeasuring), ResourceHelper.GetString("Measure3D"));
 			RegisterBaseObjectType(groupMeasureTools, typeof(BMeasureText), ResourceHelper.GetString("MeasureText"));
 
 			//private classes (internal type)

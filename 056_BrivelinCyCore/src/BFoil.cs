@@ -3,7 +3,9 @@ using System.Runtime.Serialization;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
 
 namespace Torvolio.CyCore
 {
@@ -21,6 +23,11 @@ namespace Torvolio.CyCore
 		private bool isSelectable;
 		[NonSerialized]
 		private bool modified;
+		/// <summary>
+		/// The chunks of the foil's objects that could not be read on loading; kept (and saved
+		/// again) so that they are not lost. Null while there is none.
+		/// </summary>
+		internal FileChunkList objectBlackBox;
 
 		public BFoil(Document doc, string name, WorkingPlane workingPlane)
 			: this(doc, name, workingPlane, true)
@@ -49,6 +56,7 @@ namespace Torvolio.CyCore
 			this.foilName = info.GetString("FoilName");
 			this.workingPlane = (WorkingPlane)info.GetValue("WorkingPlane", typeof(WorkingPlane));
 			this.isSelectable = info.GetBoolean("IsSelectable");
+			this.objectBlackBox = (FileChunkList)info.GetValue("ObjectBlackBox", typeof(FileChunkList));
 		}
 
 		#region properties
@@ -88,6 +96,14 @@ namespace Torvolio.CyCore
 					this.Document.SetDirtyFlag(true);
 				}
 			}
+		}
+
+		/// <summary>
+		/// The chunks of the foil's objects that could not be read on loading (null while there is none).
+		/// </summary>
+		public FileChunkList ObjectBlackBox
+		{
+			get { return this.objectBlackBox; }
 		}
 
 		#endregion
@@ -164,6 +180,24 @@ namespace Torvolio.CyCore
 			info.AddValue("FoilName", this.foilName);
 			info.AddValue("WorkingPlane", this.workingPlane);
 			info.AddValue("IsSelectable", this.isSelectable);
+			info.AddValue("ObjectBlackBox", this.objectBlackBox);
+		}
+
+		/// <summary>
+		/// Marks the bounds of the scene nodes of the objects passed (of all the foil's objects when
+		/// null) as to be computed again.
+		/// </summary>
+		public void InvalidateBoundaries(BaseObjectCollList objects)
+		{
+			foreach (IBaseObject member in objects ?? this.BaseObjectList)
+			{
+				BaseObject baseObject = member as BaseObject;
+				ISceneNode node = baseObject != null ? baseObject.GetVisualizationObject() : null;
+				if (node != null)
+				{
+					node.InvalidateBounds(true);
+				}
+			}
 		}
 
 		#endregion

@@ -27,7 +27,7 @@ namespace Torvolio.CyCore
 	/// own geometry in its override and calls the base.
 	/// </summary>
 	[Serializable]
-	public abstract class BaseObject : CyDialogObject, IBaseObject, ICloneable, IDeserializationCallback, ICustom2DRepProvider, IComparable
+	public abstract class BaseObject : CyDialogObject, IBaseObject, ICloneable, IDeserializationCallback, ICustom2DRepProvider, IComparable, Groups.IGroupableBaseObject
 	{
 		#region static members
 
@@ -44,6 +44,26 @@ namespace Torvolio.CyCore
 			if (CursorRequest != null)
 			{
 				CursorRequest(source, eventArgs);
+			}
+		}
+
+		/// <summary>
+		/// Brings an object file name read from a document into the form this program keeps it
+		/// in: an absolute name that does not exist here (written by an older version or another
+		/// installation) is made relative to the catalogue folder that holds the file, so that it
+		/// is loaded from this installation's catalogue. Other names stay as they are.
+		/// </summary>
+		public static void ConvertToCaadOne(ref string fileName)
+		{
+			if (string.IsNullOrEmpty(fileName) || Torvolio.PrilaZo.IO.PathListItem.IsRelativePath(fileName) || System.IO.File.Exists(fileName))
+			{
+				return;
+			}
+
+			string relativeName = Torvolio.PrilaZo.IO.IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Object].DefaultPaths.TryGetRelativePath(fileName);
+			if (relativeName != null)
+			{
+				fileName = relativeName;
 			}
 		}
 
@@ -661,6 +681,92 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// The placed object group the object is a member of while the group stands in the
+		/// document (set when the group's objects were read, cleared once it is dissolved).
+		/// </summary>
+		[NonSerialized]
+		protected Groups.BBaseObjectGroup parentGroup;
+
+		/// <summary>
+		/// Whether the object is a member of a placed object group that is not dissolved yet.
+		/// </summary>
+		public bool IsGroupObject
+		{
+			get { return this.parentGroup != null; }
+		}
+
+		/// <summary>
+		/// Whether the object is taken out of its group as a free object when the group is dissolved.
+		/// </summary>
+		public virtual bool Dissolve
+		{
+			get { return true; }
+		}
+
+		/// <summary>
+		/// Called on each member after the objects of a group were read: the object now belongs
+		/// to that group.
+		/// </summary>
+		public virtual void AfterGroupSerialization(Groups.BBaseObjectGroup parentGroup)
+		{
+			this.parentGroup = parentGroup;
+		}
+
+		/// <summary>
+		/// Called on each member after the members of a group were inserted into the document.
+		/// </summary>
+		public virtual void AfterGroupsElementDocInserted()
+		{
+		}
+
+		/// <summary>
+		/// Called on each member while its group is dissolved. With move the object is taken from
+		/// the placement its group was saved with into the placement of the placed group.
+		/// </summary>
+		public virtual void FinalizeGroupDissolving(bool move)
+		{
+			if (move && this.parentGroup != null && this.parentGroup.SavedGroup != null)
+			{
+				this.Transform(this.parentGroup.SavedGroup.Transformation.Inverse(), false);
+				this.Transform(this.parentGroup.Transformation.Matrix, false);
+			}
+		}
+
+		/// <summary>
+		/// Called on each member after its group was dissolved: the object is free again.
+		/// </summary>
+		public virtual void AfterGroupDissolved()
+		{
+			this.parentGroup = null;
+		}
+
+		/// <summary>
+		/// The copies that stand for the object in a group being saved: a copy of the object,
+		/// marked to be written as a group member (objects with children add theirs).
+		/// </summary>
+		/// <param name="objects">The objects that are saved as the group.</param>
+		public virtual List<Groups.IGroupableBaseObject> CloneChildWithChildren(List<Groups.IGroupableBaseObject> objects)
+		{
+			BaseObject clone = (BaseObject)this.Clone();
+			clone.SaveAsGroup = true;
+			return new List<Groups.IGroupableBaseObject> { clone };
+		}
+
+		/// <summary>
+		/// Adds the objects that belong to the object (its children) to the members of a group.
+		/// </summary>
+		public virtual void GroupAddChildren(List<Groups.IGroupableBaseObject> elementList)
+		{
+		}
+
+		/// <summary>
+		/// Takes out of the list the objects that the object brings along itself (its children).
+		/// </summary>
+		public virtual void CheckListforChildren(List<Groups.IGroupableBaseObject> list)
+		{
+		}
+
+		/// <summary>
 		/// The text that names the object in lists (parts lists, quantities): its name, else the
 		/// name of its kind.
 		/// </summary>
@@ -698,6 +804,15 @@ namespace Torvolio.CyCore
 		/// Whether mutators (objects cutting others) leave nothing of the object to show.
 		/// </summary>
 		public virtual bool IsInvisibleByMutator()
+		{
+			return false;
+		}
+
+		/// <summary>
+		/// Whether mutators (objects cutting others) cut into the object, so that DoMutation has
+		/// work to do.
+		/// </summary>
+		public virtual bool IsIntersectedByMutator()
 		{
 			return false;
 		}

@@ -1171,6 +1171,43 @@ namespace Torvolio.CyCore
 			return foundObject;
 			}
 
+		/// <summary>
+		/// Collects the objects of type T on the given foil, or on all foils when foil is null.
+		/// With searchGroups the members of groups are searched too (at any depth); with
+		/// includeDerivedTypes objects of types derived from T match as well, else only T itself.
+		/// </summary>
+		public List<T> FindBaseObjectsByType<T>(bool searchGroups = false, BFoil foil = null, bool includeDerivedTypes = true) where T : class
+			{
+			List<T> found = new List<T>();
+			foreach (IBaseObject member in this.docGroup.BaseObjectList)
+				{
+				BFoil layer = member as BFoil;
+				if (layer != null && (foil == null || layer == foil))
+					{
+					this.CollectBaseObjectsByType(layer.BaseObjectList, searchGroups, includeDerivedTypes, found);
+					}
+				}
+
+			return found;
+			}
+
+		private void CollectBaseObjectsByType<T>(BaseObjectCollList coll, bool searchGroups, bool includeDerivedTypes, List<T> found) where T : class
+			{
+			foreach (IBaseObject obj in coll)
+				{
+				if (includeDerivedTypes ? obj is T : obj.GetType() == typeof(T))
+					{
+					found.Add(obj as T);
+					}
+
+				BGroup group = obj as BGroup;
+				if (searchGroups && group != null)
+					{
+					this.CollectBaseObjectsByType(group.BaseObjectList, searchGroups, includeDerivedTypes, found);
+					}
+				}
+			}
+
 		#endregion document operations
 
 		#region clipboard commands
@@ -1650,6 +1687,22 @@ namespace Torvolio.CyCore
 				this.viewMansToggleBehavior = 0;
 
 				this.viewMansEnabled = true;
+				}
+			}
+
+		/// <summary>
+		/// Marks the bounds of the objects on the given layer (foil), or on all layers when null,
+		/// as to be computed again.
+		/// </summary>
+		public void InvalidateLayerBoundaries(BFoil foil)
+			{
+			foreach (IBaseObject member in this.DocumentGroup.BaseObjectList)
+				{
+				BFoil layer = member as BFoil;
+				if (layer != null && (foil == null || layer == foil))
+					{
+					layer.InvalidateBoundaries(null);
+					}
 				}
 			}
 		#endregion maintain ViewMans

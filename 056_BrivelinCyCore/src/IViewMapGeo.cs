@@ -8,6 +8,7 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyVisu.Public;
+using Torvolio.PrilaZo.IO;
 
 namespace Torvolio.CyCore
 {
@@ -95,6 +96,11 @@ namespace Torvolio.CyCore
 		void OnKeyUp(object sender, KeyEventArgs e);
 
 		bool ProcessDialogKey(Keys keyData);
+
+		/// <summary>
+		/// Starts the tool that places the given file (object, symbol, material...) in this view.
+		/// </summary>
+		void StartInsertionTool(string fileName, CyFileType fileType, int keyState);
 
 		void OnDragDrop(object sender, DragEventArgs e);
 

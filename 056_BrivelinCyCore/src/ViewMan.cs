@@ -42,7 +42,29 @@ namespace Torvolio.CyCore
 			this.IsUnique = true;
 		}
 
+		/// <summary>
+		/// The flags an element passes to Document.DisableAllViewMans while it inserts or rebuilds
+		/// objects: the view managers collect the updates and redraw once when enabled again.
+		/// </summary>
+		public const ViewManEnableToggleFlags DefaultViewManUpdateFlags = ViewManEnableToggleFlags.AccumulateUpdates;
+
 		#region properties
+
+		/// <summary>
+		/// The first view map of the view manager; null while no view shows it.
+		/// </summary>
+		public IViewMap ViewMap
+		{
+			get { return this.Count > 0 ? this[0] : null; }
+		}
+
+		/// <summary>
+		/// The view of the first view map; null while no view shows the view manager.
+		/// </summary>
+		public IView View
+		{
+			get { return this.Count > 0 ? this[0].View : null; }
+		}
 
 		public Document ViewManDoc
 		{

@@ -28,14 +28,6 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// The first view map of the view manager; null while no view shows it.
-		/// </summary>
-		public IViewMap ViewMap
-		{
-			get { return this.Count > 0 ? this[0] : null; }
-		}
-
-		/// <summary>
 		/// The fill this view gives the object's areas; null for the object's own fill.
 		/// </summary>
 		public virtual HatchFillProperties GetFillProperties(BaseObject baseObject)

@@ -18,8 +18,6 @@ using Torvolio.CyGUI;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Public.NonVisualChunks;
-using Torvolio.CyVisu.Public.Brushes;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.Graphics2D;

@@ -20,7 +20,6 @@ using Torvolio.PrilaZo.IO;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyVisu.Text;
 using HiddenLine = Torvolio.CyMath.HiddenLine;
 
 namespace Torvolio.CyCore

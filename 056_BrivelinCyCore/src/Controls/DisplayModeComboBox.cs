@@ -3,7 +3,6 @@ using System.Text;
 using Torvolio.CyGUI.Controls;
 
 
-using Torvolio.CyVisu.Port;
 using Torvolio.CyVisu.Public;
 
 namespace Torvolio.CyCore.Controls

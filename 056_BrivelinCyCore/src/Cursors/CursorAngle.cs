@@ -145,7 +145,7 @@ namespace Torvolio.CyCore.Cursors
 
 
                 // Draw arrowheads indicating which directions the lines are pointing in.
-                double lengthOfArrow = DrawingSettings.ArrowLength;
+                double lengthOfArrow = Torvolio.CyCore.Measuring.CursorMeasuring.CursorArrowLength(radius);
                 Vector2 o = viewMap2D.DCtoViewManC(new Point(0, 0));
 							
                 // Empirical value 12.
@@ -196,7 +196,7 @@ namespace Torvolio.CyCore.Cursors
 
                 // Which of the two line will determine themselves as the baseline for determining the angle,
                 // depends on whether view will be showing a reversed X axis (mirrored).
-                if (FrontEnd.Configuration.Presentation.MirroredModel)
+                if (viewMap2D.CoordinateTransformation.ScaleX < 0.0)
                     this.DrawAngleText(graphics, line, line2);
                 else
                     this.DrawAngleText(graphics, line2, line);

@@ -6,7 +6,6 @@ using Torvolio.CyGUI.Drawing;
 using Geo2D = Torvolio.CyMath.Geo2D;
 using Geo3D = Torvolio.CyMath.Geo3D;
 
-using Torvolio.CyVisu.Builder;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;

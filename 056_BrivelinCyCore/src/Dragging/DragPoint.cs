@@ -1,7 +1,6 @@
 using System;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
-using Torvolio.CyVisu.Drawing;
 
 namespace Torvolio.CyCore.Dragging
 {

@@ -3,8 +3,6 @@ using System.Windows.Forms;
 using Torvolio.CyCore.Export;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Docking;
-using Torvolio.CyVisu.Sheet.Plugin;
 using Torvolio.PrilaZo.IO;
 using System.IO;
 

@@ -277,7 +277,7 @@ namespace Torvolio.CyCore.Export
             }
 
             // Receives the template path as entered, not the resolved projectFile.
-            lstLabel.AutoProjectFile = this.Props.TemplateFile;
+            lstLabel.AutoDesignerFile = this.Props.TemplateFile;
             
             try
             {

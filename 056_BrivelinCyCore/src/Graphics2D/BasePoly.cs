@@ -3,7 +3,6 @@ using System.Collections;
 using System.Runtime.Serialization;
 using System.Xml.Serialization;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Base.Base2D;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.V2D;
 using Torvolio.PrilaZo;

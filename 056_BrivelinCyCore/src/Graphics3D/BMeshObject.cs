@@ -22,11 +22,9 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Util;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Files;
 using Torvolio.CySolid;
-using Torvolio.CySolid.Visualization;
 using Torvolio.CySolid.Collections;
 
 namespace Torvolio.CyCore.Graphics3D

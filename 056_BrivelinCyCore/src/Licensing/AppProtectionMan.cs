@@ -4,11 +4,11 @@ using Torvolio.PrilaZo;
 namespace Torvolio.CyCore
 {
 	/// <summary>
-	/// The application's protection manager: it sets the version flags from the licence and
-	/// enables a special edition whose key it can verify. The licence service (the SevLock
-	/// library the licence component asks) is not part of this build, so no licence and no
-	/// special edition key can be verified: the application runs as an expired demo and every
-	/// special edition is refused.
+	/// The application's protection manager: it sets the version flags from the application's
+	/// licence component and enables a special edition whose key it can verify. The SevLock key
+	/// library that the licence component asks is not here (see its stand-in in PrilaZo), so no
+	/// licence and no special edition key verifies: the application runs as an expired demo and
+	/// every special edition is refused.
 	/// </summary>
 	internal class AppProtectionMan
 	{
@@ -27,12 +27,11 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// Sets the version flags: without a verified licence the version is a demo whose trial has ended.
+		/// Sets the version flags from the licence the application's licence component finds.
 		/// </summary>
 		internal void ReadGlobalVersionFlags()
 		{
-			Application.Version.TrialDaysLeft = 0;
-			Application.Version.Demo = true;
+			Application.a_.SetVersionInformation();
 		}
 	}
 }

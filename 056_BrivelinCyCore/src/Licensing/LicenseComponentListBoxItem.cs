@@ -52,9 +52,9 @@ namespace Torvolio.CyCore.Licensing {
 				return;
 			
 			myItemImage = ResourceHelper.LoadBitmap(A.PP.L(126287));
-			myItemName = data.P;
-			myItemDescription = data.F;
-			myItemVersion = data.V;
+			myItemName = data.APP;
+			myItemDescription = data.Produced;
+			myItemVersion = data.Version;
 			
 			myLicenseComponent = data;
 			myLicenseComponentDlg = data as ILicenseComponentDialog;

@@ -27,12 +27,12 @@ namespace Torvolio.CyCore.Licensing {
 		: base(DialogCreateFlags.None) {
 			InitializeComponent();
 
-			if(Torvolio.PrilaZo.Win32.SevLockApi.WithLicencePBS)
+			if(Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVELVATIX)
 				myLicenceButton.Text = A.PP.L(126672) + myLicenceButton.Text;
 
 			// The licence button appears with either licence kind, while the fingerprint button
 			// works only for the VW kind.
-			bool isVisible = Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVW || Torvolio.PrilaZo.Win32.SevLockApi.WithLicencePBS;
+			bool isVisible = Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVW || Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVELVATIX;
 			myLicenceButton.Visible = isVisible;
 			myLicenceButton.Enabled = isVisible;
 
@@ -83,7 +83,7 @@ namespace Torvolio.CyCore.Licensing {
 			try
 			{
 
-				if (Torvolio.PrilaZo.Win32.SevLockApi.WithLicencePBS)
+				if (Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVELVATIX)
 
 				{
 					string strErrorDescription = string.Empty;

@@ -323,7 +323,7 @@ namespace Torvolio.CyCore.Serialization
                         else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_MATERIAL)
                         {
                             MI mi = new MI();
-                            mi.m = CygFile.DecodeMaterialChunk(chunk, out mi.diffuseTextureGUID, out mi.ambientTextureGUID, out mi.normalMapTextureGUID, out mi.nameGUID, true);
+                            mi.m = CygFile.DecodeMaterialChunk(chunk, out mi.diffuseTextureGUID, out mi.ambientTextureGUID, out mi.normalMapTextureGUID, out mi.nameGUID, true, out _);
                             int index = this.reconstructBuffer.Materials.Add(mi);
                         }
                         else if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_TEXTURE)

@@ -1,7 +1,6 @@
 using System;
 using System.ComponentModel;
 using Torvolio.PrilaZo;
-using Torvolio.CyVisu.Rendering;
 using Torvolio.CyMath;
 using Torvolio.CyGUI.Base;
 using System.Resources;

@@ -1,5 +1,4 @@
 using Torvolio.PrilaZo;
-using Torvolio.CyVisu.Rendering;
 using Torvolio.CyMath;
 using Torvolio.CyGUI.Base;
 

@@ -1,7 +1,6 @@
 using System.Windows.Forms;
 
 using Torvolio.CyGUI;
-using Torvolio.CyGUI.Ribbon;
 
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Collections;

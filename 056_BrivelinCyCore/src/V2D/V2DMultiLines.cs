@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.Serialization;
 using System.Drawing;
-using Torvolio.BrasaVel.Graphics;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;

@@ -5,7 +5,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyCore.Collections;
-using Torvolio.BrasaVel.Graphics;
 using Torvolio.PrilaZo;
 
 namespace Torvolio.CyCore.V2D

@@ -386,6 +386,43 @@ namespace Torvolio.CyCore.V2D
 		}
 
 		/// <summary>
+		/// Adds one object itself (no copy) to the view and draws it again.
+		/// </summary>
+		/// <param name="zoomAll">True to fit the view to all objects afterwards.</param>
+		public void Add(V2DObject v2dObject, bool zoomAll)
+		{
+			if (v2dObject == null)
+			{
+				return;
+			}
+			EnsureView();
+			this.viewMan.InsertV2DObject(this.content, v2dObject);
+			if (zoomAll)
+			{
+				ZoomAll();
+			}
+			else
+			{
+				InvalidateView();
+			}
+		}
+
+		/// <summary>
+		/// Inserts a document object into the view's document (without undo); the view shows its 2D
+		/// representation.
+		/// </summary>
+		public void Insert(BaseObject baseObject)
+		{
+			if (baseObject == null)
+			{
+				return;
+			}
+			EnsureView();
+			this.viewDocument.Insert(baseObject, null, Document.UndoMode.None);
+			InvalidateView();
+		}
+
+		/// <summary>
 		/// Adds one object to the view.
 		/// </summary>
 		public void Insert(V2DObject v2dObject)

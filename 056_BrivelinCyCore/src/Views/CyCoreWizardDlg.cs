@@ -8,7 +8,6 @@ using System.Windows.Forms;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Presentation;
 
 using Torvolio.PrilaZo;
 

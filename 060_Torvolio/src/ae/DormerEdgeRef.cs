@@ -1,6 +1,5 @@
 using System;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Geometry;
 using Torvolio.CyRoof;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;

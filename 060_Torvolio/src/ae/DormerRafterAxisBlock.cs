@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Geometry;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyRoof;

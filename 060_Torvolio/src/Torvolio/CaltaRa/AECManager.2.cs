@@ -487,14 +487,14 @@ namespace Torvolio.CaltaRa {
 
             switch (reason) {
                 case BaseObjectEventDescription.Created:
-                case BaseObjectEventDescription.CreatedForUndo:
+                case BaseObjectEventDescription.ObjectUndoInserted:
                     InsertElement(element);
                     break;
                 case BaseObjectEventDescription.Deleted:
-                case BaseObjectEventDescription.DeletedForUndo:
+                case BaseObjectEventDescription.ObjectUndoRemoved:
                     RemoveElement(element, null);
                     break;
-                case BaseObjectEventDescription.Updated:
+                case BaseObjectEventDescription.ObjectUpdated:
                     ChangeElement(element, reactive);
                     break;
                 case BaseObjectEventDescription.Moved:

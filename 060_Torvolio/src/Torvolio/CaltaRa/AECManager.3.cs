@@ -659,11 +659,11 @@ namespace Torvolio.CaltaRa
                 textProperties.CopyValuesFrom(autoPositionTextSettings.AutoPositionProps.TextProps);
                 // One undo entry covers every label change. It is closed after the finally block,
                 // so it is closed even when an error was only logged.
-                view.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, Strings.strAutoPosTextPlural);
+                view.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Strings.strAutoPosTextPlural);
                 try
                 {
                     // The top view stays live while the other views are suspended until the end.
-                    view.Document.DisableAllViewMans(ViewManEnableToggleFlags.ExceptTopViewMan);
+                    view.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                     var baseObjectCollList = new BaseObjectCollList();
                     foreach (var foil in autoPositionTextSettings.AffectedFoils)
                     {
@@ -713,13 +713,13 @@ namespace Torvolio.CaltaRa
                             else
                             {
                                 var bchildTextPosition2 = new BChildTextPosition(view.Document, (BaseObject)baseObject, view, false, textProperties, childTextPositionProperties, aecelem.GetTextPosition());
-                                view.Document.Insert(bchildTextPosition2, bfoil, Document.UndoMode.Redo);
+                                view.Document.Insert(bchildTextPosition2, bfoil, Document.UndoMode.CreateItem);
                             }
                         }
                     }
                     if (baseObjectCollList?.Count > 0)
                     {
-                        view.Document.Remove(baseObjectCollList, Document.UndoMode.Redo);
+                        view.Document.Remove(baseObjectCollList, Document.UndoMode.CreateItem);
                     }
                 }
                 catch (Exception ex)
@@ -759,7 +759,7 @@ namespace Torvolio.CaltaRa
                 foilFillPropertiesDialog.Initialize(bfoilAEC, tpvm, baseList);
                 if (foilFillPropertiesDialog.ShowDialog() == DialogResult.OK)
                 {
-                    tpvm.ViewManDoc.UpdateAllViews(ViewUpdateReason.Undefined, null);
+                    tpvm.ViewManDoc.UpdateAllViews(ViewUpdateReason.None, null);
                 }
             }
         }

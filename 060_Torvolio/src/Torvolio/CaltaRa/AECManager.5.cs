@@ -333,7 +333,7 @@ namespace Torvolio.CaltaRa
 				// Affected strip foundations are clipped against the point foundations of the
 				// story.
 				fl(args, affected, pointFoundations, false);
-				environment.Document.UpdateAllViews(ViewUpdateReason.GeometryChanged, null);
+				environment.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, null);
 				environment.Document.ViewManInsert(foundation, false);
 			}
 		}
@@ -351,7 +351,7 @@ namespace Torvolio.CaltaRa
 			if (story == null) return;
 			bool isModify = false;
 			// During a Modify undo entry, the second DeleteWall argument is false.
-			if (foundation.Document.DocUndoManager.CurrentEntry != null && foundation.Document.DocUndoManager.CurrentEntry.TheType == UndoManager.UndoType.Modify) isModify = true;
+			if (foundation.Document.DocUndoManager.CurrentEntry != null && foundation.Document.DocUndoManager.CurrentEntry.TheType == UndoManager.UndoType.Changed) isModify = true;
 			ArrayList wallSides = story.DeleteWall(foundation, !isModify);
 			BaseObjectCollList affected = new BaseObjectCollList();
 			WallIntersector.RemoveOneWallEx(foundation, story.CurrentFoil, story, true, affected);

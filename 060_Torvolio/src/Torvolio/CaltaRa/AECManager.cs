@@ -124,7 +124,7 @@ public sealed partial class AECManager
 		}
 		else
 		{
-			AECManager.aecTables = new CyConfig(Torvolio.CaltaRa.Resources.Strings.filAecTables, false, CyConfigStorageType.Resource);
+			AECManager.aecTables = new CyConfig(Torvolio.CaltaRa.Resources.Strings.filAecTables, false, CyConfigStorageType.AppPath);
 		}
 		AECManager.materialContainer.Read();
 		AECManager.RegisterBaseProperties();
@@ -176,7 +176,7 @@ public sealed partial class AECManager
 		// Railings, fences and symbols already have registry entries. Their loaders and writers
 		// are added to those existing entries, and their IDs are looked up with IndexOf rather
 		// than created with Add.
-		IORegister iORegister6 = IOManager.IORegistry[CyFileType.BarRailing];
+		IORegister iORegister6 = IOManager.IORegistry[CyFileType.Railings];
 		iORegister6.Loaders.Add(new RailingLoader());
 		iORegister6.Writers.Add(new RailingWriter());
 		iORegister6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.None);
@@ -184,7 +184,7 @@ public sealed partial class AECManager
 		iORegister6.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strRailingDetailsFormat;
 		iORegister6.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarRailingUnknown;
 		AECManager.DocumentHandling.CustomRailingFileTypeID = IOManager.IORegistry.IndexOf(iORegister6);
-		IORegister iORegister7 = IOManager.IORegistry[CyFileType.BarFence];
+		IORegister iORegister7 = IOManager.IORegistry[CyFileType.Fences];
 		iORegister7.Loaders.Add(new FenceLoader());
 		iORegister7.Writers.Add(new FenceWriter());
 		iORegister7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.None);

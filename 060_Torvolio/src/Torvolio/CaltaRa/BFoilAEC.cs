@@ -99,7 +99,7 @@ namespace Torvolio.CaltaRa
 		public override void UpdateModified( BaseObjectEventArgs eventArgs )
 		{
 			base.UpdateModified( eventArgs );
-			if ( eventArgs.Description == BaseObjectEventDescription.TransformEnd )
+			if ( eventArgs.Description == BaseObjectEventDescription.ObjectFinalizedTransform )
 			{
 				BFoilAEC foil = eventArgs.Data as BFoilAEC;
 				if ( foil != null )
@@ -181,7 +181,7 @@ namespace Torvolio.CaltaRa
 					}
 
 					viewMan.AdjustVisibility();
-					viewMan.ViewMap.UpdateView( ViewUpdateReason.Visibility, viewMan.ViewMap );
+					viewMan.ViewMap.UpdateView( ViewUpdateReason.ViewSettings, viewMan.ViewMap );
 				}
 			}
 		}
@@ -694,7 +694,7 @@ namespace Torvolio.CaltaRa
 			// Without a story, the drop level is the foil's own plane height.
 			if ( m_Story == null ) return workingPlane.PlanePoint.z;
 
-			return m_Story.LevelAtPos( point, bottom ? StoryLevelType.BottomLevel : StoryLevelType.TopLevel, false );
+			return m_Story.LevelAtPos( point, bottom ? StoryLevelType.FinishedFloor : StoryLevelType.FinishedCeiling, false );
 		}
 
 		/// <summary>Adjusts the level of the foil.</summary>

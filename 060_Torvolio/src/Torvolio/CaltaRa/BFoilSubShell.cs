@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.Serialization;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Undo;
 using Torvolio.CaltaRa.Elements;
 
 namespace Torvolio.CaltaRa

@@ -6,7 +6,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.Serialization;
 
-using ICyCloneable = Torvolio.PrilaZo.ICloneable;
 using CyBaseArgumentNullException = Torvolio.PrilaZo.BaseArgumentNullException;
 using CyClassVersionAttribute = Torvolio.PrilaZo.Attributes.ClassVersionAttribute;
 

@@ -7,7 +7,6 @@ using Torvolio.PrilaZo.Globalization;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Attributes;
 
 namespace Torvolio.CaltaRa
 {

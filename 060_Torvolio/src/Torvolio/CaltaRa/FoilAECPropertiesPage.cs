@@ -63,7 +63,7 @@ namespace Torvolio.CaltaRa
 			}
 			else
 			{
-				InitializePage();
+				InitializeComponent();
 			}
 		}
 
@@ -181,14 +181,14 @@ namespace Torvolio.CaltaRa
 		{
 			// This guard prevents re-entry while data is being transferred. A re-entrant call
 			// applies nothing.
-			if ( updatingDialogData == true ) return UpdateDialogDataResult.NothingApplied;
+			if ( updatingDialogData == true ) return UpdateDialogDataResult.NoOperation;
 			updatingDialogData = true;
 
 			FoilAECProperties foilProperties = this.Data as  FoilAECProperties;
 			if ( foilProperties == null )
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
             UpdateDialogDataResult result;
             if (updateDialogData)
@@ -201,11 +201,11 @@ namespace Torvolio.CaltaRa
 				foilProperties.IgnoreQuantities = this.chkNoQuantitites.Checked;
 				foilProperties.OnlyInOneFoilVisible = chkFoilVisibility.Checked;
 
-				result = UpdateDialogDataResult.DataApplied;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
-				result = UpdateDialogDataResult.DataRead;
+				result = UpdateDialogDataResult.DialogUpdated;
 
 				this.edtName.Text				= foilProperties.ObjectName;
 				this.numLevel.Value				= foilProperties.Level;
@@ -221,7 +221,7 @@ namespace Torvolio.CaltaRa
 		{
 			base.PostInitialize ();
 
-			InitializePage();
+			InitializeComponent();
 		}
 
         private void FoilPropertiesPage_FinishingDialogPage(object sender, CyFinishDialogEventArgs e)

@@ -157,8 +157,8 @@ namespace Torvolio.CaltaRa
       this.cbFillStyle.SelectedHatchStyle = FoilFillPropertiesDialog.lastSettings.HatchStyle;
       this.clrFilling.Color = FoilFillPropertiesDialog.lastSettings.FillColor;
 
-      this.chkWithFilling.Checked = FoilFillPropertiesDialog.lastSettings.FillStyle != FillStyle.None;
-      this.chkFillStyle.Checked = !(FoilFillPropertiesDialog.lastSettings.FillStyle == FillStyle.Color);
+      this.chkWithFilling.Checked = FoilFillPropertiesDialog.lastSettings.FillStyle != FillStyle.Empty;
+      this.chkFillStyle.Checked = !(FoilFillPropertiesDialog.lastSettings.FillStyle == FillStyle.Solid);
 
       this.view2DControl.MouseWheel += new MouseEventHandler(this.View2DControl_MouseWheel);
     }
@@ -537,7 +537,7 @@ namespace Torvolio.CaltaRa
 
         this.chkFillStyle.Checked = curBaseObject.CustomFillStyle == FillStyle.Hatch;
         this.cbFillStyle.SelectedHatchStyle = curBaseObject.CustomHatchStyle;
-        this.chkWithFilling.Checked = curBaseObject.CustomFillStyle != FillStyle.None;
+        this.chkWithFilling.Checked = curBaseObject.CustomFillStyle != FillStyle.Empty;
       }
       else
       {
@@ -566,7 +566,7 @@ namespace Torvolio.CaltaRa
 
         this.chkFillStyle.Checked = hatchObj.FillStyle == FillStyle.Hatch;
         this.cbFillStyle.SelectedHatchStyle = hatchObj.HatchStyle;
-        this.chkWithFilling.Checked = hatchObj.FillStyle != FillStyle.None;
+        this.chkWithFilling.Checked = hatchObj.FillStyle != FillStyle.Empty;
       }
       else
       {
@@ -583,7 +583,7 @@ namespace Torvolio.CaltaRa
     private void View2DControl_MouseWheel(object sender, MouseEventArgs e)
     {
       ((ViewMapGeo)this.viewMap).OnMouseWheel(sender, e);
-      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.VisibilitiesChanged, (IViewMap)this.viewMap);
+      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.ViewSettings, (IViewMap)this.viewMap);
     }
 
     private void View2DControl_Loaded(object sender, EventArgs e)
@@ -813,9 +813,9 @@ namespace Torvolio.CaltaRa
       get
       {
         if (chkWithFilling.Checked)
-          return this.chkFillStyle.Checked ? FillStyle.Hatch : FillStyle.Color;
+          return this.chkFillStyle.Checked ? FillStyle.Hatch : FillStyle.Solid;
 
-        return FillStyle.None;
+        return FillStyle.Empty;
       }
     }
 
@@ -886,7 +886,7 @@ namespace Torvolio.CaltaRa
     private void View2DControl_KeyUp(object sender, KeyEventArgs e)
     {
       ((ViewMapGeo)this.viewMap).ProcessDialogKey(e.KeyData);
-      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.A, (IViewMap)this.viewMap);
+      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.InvalidateView, (IViewMap)this.viewMap);
     }
 
     private void SelectionButton_Click(object sender, EventArgs e)

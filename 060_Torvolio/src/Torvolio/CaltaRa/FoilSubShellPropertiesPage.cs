@@ -31,7 +31,7 @@ namespace Torvolio.CaltaRa
 
 		/// <summary>
 		/// With preInitialize set, no controls are built here. Only the size and caption are read
-		/// from the resources, and InitializePage runs later from PostInitialize.
+		/// from the resources, and InitializeComponent runs later from PostInitialize.
 		/// </summary>
 		public FoilSubShellPropertiesPage(bool preInitialize)
 		{
@@ -45,7 +45,7 @@ namespace Torvolio.CaltaRa
 				preInitText = preInitResources.GetString("$this.Text");
 				return;
 			}
-			InitializePage();
+			InitializeComponent();
 		}
 		
 		/// <summary>
@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa
 			{
 				// A call made while a transfer is already running returns at once, so the two
 				// directions never interleave.
-				return UpdateDialogDataResult.UpdateSuppressed;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			
 			updatingDialogData = true;
@@ -142,7 +142,7 @@ namespace Torvolio.CaltaRa
 				// The flag is cleared on every exit. If it stayed set, every later call would
 				// return UpdateSuppressed.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.NoUpdatePerformed;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
 
@@ -151,11 +151,11 @@ namespace Torvolio.CaltaRa
 			{
 				// Values from dialog edits [UI->Parameters]
 				properties.ObjectName = this.edtName.Text;
-				returnValue = UpdateDialogDataResult.UpdateSuccessful;
+				returnValue = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
-                returnValue = UpdateDialogDataResult.ControlsUpdated;
+                returnValue = UpdateDialogDataResult.DialogUpdated;
 
 				// Parameters [Parameters->UI]
                 this.edtName.Text = properties.ObjectName;
@@ -178,7 +178,7 @@ namespace Torvolio.CaltaRa
 		public override void PostInitialize()
 		{
 			base.PostInitialize();
-            this.InitializePage();
+            this.InitializeComponent();
 		}
 
 		#endregion

@@ -92,11 +92,11 @@ namespace Torvolio.CaltaRa
 			// The guard stops re-entry caused by the TextChanged handlers firing while the
 			// controls are being filled.
 			if( updatingDialogData )
-                return UpdateDialogDataResult.Loop;
+                return UpdateDialogDataResult.NoOperation;
 
             ProjectAdressData dd = Data as ProjectAdressData;
             if (dd == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
 			// The flag stays set while values move in either direction and is cleared before
 			// returning.
@@ -114,7 +114,7 @@ namespace Torvolio.CaltaRa
                 editPostalCode.Text = dd.PostalCode;
                 editTown.Text      = dd.Town;
                 editRemarks.Text   = dd.Remarks;
-                result = UpdateDialogDataResult.Success;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -125,7 +125,7 @@ namespace Torvolio.CaltaRa
                 dd.PostalCode  = editPostalCode.Text;
                 dd.Town     = editTown.Text;
                 dd.Remarks  = editRemarks.Text;
-                result = UpdateDialogDataResult.DataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             }
             updatingDialogData = false;
 			return result;

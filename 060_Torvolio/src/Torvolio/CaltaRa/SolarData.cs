@@ -6,7 +6,6 @@ using Torvolio.CyMath;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.Serialization;
 
-using ICyCloneable = Torvolio.PrilaZo.ICloneable;
 using CyBaseArgumentNullException = Torvolio.PrilaZo.BaseArgumentNullException;
 
 namespace Torvolio.CaltaRa

@@ -8,7 +8,6 @@ using Torvolio.CyMath;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.Serialization;
 
-using ICyCloneable = Torvolio.PrilaZo.ICloneable;
 using ICyCopyable = Torvolio.PrilaZo.ICopyable<Torvolio.CaltaRa.SolarReimbursementData>;
 using CyBaseArgumentNullException = Torvolio.PrilaZo.BaseArgumentNullException;
 

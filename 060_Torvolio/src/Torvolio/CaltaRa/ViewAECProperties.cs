@@ -11,7 +11,6 @@ using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Localization;
 
 namespace Torvolio.CaltaRa
 {
@@ -1359,10 +1358,10 @@ namespace Torvolio.CaltaRa
                 this.roofSurfaceLineProps.Width = 0.18f;
                 this.roofSurfaceLineProps.LineColor = Color.Black;
                 this.roofSurfaceLineProps.LineStyle = LineStyle.Solid;
-                this.roofSurfaceLineProps.PenStyle = PenStyle.ByLayer;
+                this.roofSurfaceLineProps.PenStyle = PenStyle.Solid;
 
                 this.roofSurfaceFillProps = new HatchFillProperties();
-                this.roofSurfaceFillProps.FillStyle = FillStyle.WHHS;
+                this.roofSurfaceFillProps.FillStyle = FillStyle.Solid;
                 this.roofSurfaceFillProps.BackColor = Color.WhiteSmoke;
                 this.roofSurfaceFillProps.FillColor = Color.WhiteSmoke;
 
@@ -1372,7 +1371,7 @@ namespace Torvolio.CaltaRa
                 this.roofPitchLineProps.Width = 0.13f;
                 this.roofPitchLineProps.LineColor = Color.Black;
                 this.roofPitchLineProps.LineStyle = LineStyle.Solid;
-                this.roofPitchLineProps.PenStyle = PenStyle.ByLayer;
+                this.roofPitchLineProps.PenStyle = PenStyle.Solid;
 
                 this.roofPitchLineDistance = 0.2;
 
@@ -1390,7 +1389,7 @@ namespace Torvolio.CaltaRa
                 this.roofEdgesAboutCutLineProps.LineStyle = LineStyle.Solid;
                 // The cut edges, the walls under the roof and the contour lines use ByBlock. The
                 // roof surface and pitch lines use ByLayer.
-                this.roofEdgesAboutCutLineProps.PenStyle = PenStyle.ByBlock;
+                this.roofEdgesAboutCutLineProps.PenStyle = PenStyle.Solid;
 
                 this.wallsUnderRoofDraw = false;
 
@@ -1398,11 +1397,11 @@ namespace Torvolio.CaltaRa
                 this.wallsUnderRoofLineProps.Width = 0.18f;
                 this.wallsUnderRoofLineProps.LineColor = Color.Black;
                 this.wallsUnderRoofLineProps.LineStyle = LineStyle.Solid;
-                this.wallsUnderRoofLineProps.PenStyle = PenStyle.ByBlock;
+                this.wallsUnderRoofLineProps.PenStyle = PenStyle.Solid;
                 this.wallsUnderRoofFillProps = new HatchFillProperties();
                 this.wallsUnderRoofFillProps.BackColor = Color.Gray;
                 this.wallsUnderRoofFillProps.FillColor = Color.Gray;
-                this.wallsUnderRoofFillProps.FillStyle = FillStyle.WHHS;
+                this.wallsUnderRoofFillProps.FillStyle = FillStyle.Solid;
 
                 this.roofIsobaricDraw = false;
 
@@ -1414,13 +1413,13 @@ namespace Torvolio.CaltaRa
                 this.roofIsobaricLineProps1.Width = 0.25f;
                 this.roofIsobaricLineProps1.LineColor = Color.Black;
                 this.roofIsobaricLineProps1.LineStyle = LineStyle.Solid;
-                this.roofIsobaricLineProps1.PenStyle = PenStyle.ByBlock;
+                this.roofIsobaricLineProps1.PenStyle = PenStyle.Solid;
 
                 this.roofIsobaricLineProps2 = new LineProperties();
                 this.roofIsobaricLineProps2.Width = 0.25f;
                 this.roofIsobaricLineProps2.LineColor = Color.Black;
                 this.roofIsobaricLineProps2.LineStyle = LineStyle.Solid;
-                this.roofIsobaricLineProps2.PenStyle = PenStyle.ByBlock;
+                this.roofIsobaricLineProps2.PenStyle = PenStyle.Solid;
             }
             catch (Exception e)
             {
@@ -1439,13 +1438,13 @@ namespace Torvolio.CaltaRa
                 this.stairVisibleEdgesLineProps.Width = 0.18f;
                 this.stairVisibleEdgesLineProps.LineColor = Color.Black;
                 this.stairVisibleEdgesLineProps.LineStyle = LineStyle.Solid;
-                this.stairVisibleEdgesLineProps.PenStyle = PenStyle.ByLayer;
+                this.stairVisibleEdgesLineProps.PenStyle = PenStyle.Solid;
 
                 this.stairInvisibleEdgesLineProps = new LineProperties();
                 this.stairInvisibleEdgesLineProps.Width = 0.18f;
                 this.stairInvisibleEdgesLineProps.LineColor = Color.Black;
                 this.stairInvisibleEdgesLineProps.LineStyle = LineStyle.Solid;
-                this.stairInvisibleEdgesLineProps.PenStyle = PenStyle.ByBlock;
+                this.stairInvisibleEdgesLineProps.PenStyle = PenStyle.Solid;
 
                 this.stairCutDistance = defaultStairCutDistance;
                 this.stairCutHeight = defaultStairCutHeight;
@@ -1456,7 +1455,7 @@ namespace Torvolio.CaltaRa
                 this.stairWalkinglineVisibleLineProps.Width = 0.18f;
                 this.stairWalkinglineVisibleLineProps.LineColor = Color.Black;
                 this.stairWalkinglineVisibleLineProps.LineStyle = LineStyle.Solid;
-                this.stairWalkinglineVisibleLineProps.PenStyle = PenStyle.ByLayer;
+                this.stairWalkinglineVisibleLineProps.PenStyle = PenStyle.Solid;
 
                 // A new stair arrow starts at the maximum size, 0.24 wide and 0.12 long.
                 this.stairArrowWidth = maxStairArrowWidth;

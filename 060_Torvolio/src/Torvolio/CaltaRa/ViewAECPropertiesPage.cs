@@ -141,14 +141,14 @@ namespace Torvolio.CaltaRa
 		    // which raise DataChanged; while a transfer is running a nested call returns Nothing
 		    // instead of copying half-updated values.
 		    if( updatingDialogData )
-			    return UpdateDialogDataResult.Nothing;
+			    return UpdateDialogDataResult.NoOperation;
 
             ViewAECProperties viewAECProps = Data as ViewAECProperties;
 
             // Data of any other type, or null, makes the transfer fail without touching any
             // control.
             if( viewAECProps == null )
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
         
 		    // The flag is only reset at the end of this method, so an exception between here and
 		    // there leaves it set and every later transfer returns Nothing.
@@ -180,7 +180,7 @@ namespace Torvolio.CaltaRa
                 viewAECProps.StairArrowWidth = numStairArrowWidth.Value;
                 viewAECProps.StairArrowLength = numStairArrowLength.Value;
                 viewAECProps.StairCircleRadius = numStairCircleRadius.Value;
-                result = UpdateDialogDataResult.EnableOK;
+                result = UpdateDialogDataResult.DataValidated;
             }
 		    else					//ans Control weitergeben
 		    {
@@ -204,7 +204,7 @@ namespace Torvolio.CaltaRa
                 numStairArrowWidth.Value = viewAECProps.StairArrowWidth;
                 numStairArrowLength.Value = viewAECProps.StairArrowLength;
                 numStairCircleRadius.Value = viewAECProps.StairCircleRadius;
-                result = UpdateDialogDataResult.NotEnableOK;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
 
 		    // Runs after both directions, so enabled states always match the checkboxes just

@@ -11,7 +11,7 @@ namespace Torvolio.PrilaZo.Win32
     /// <summary>
     /// Summary description for SevLock.
     /// </summary>
-    public sealed class SevLockApi
+    public sealed partial class SevLockApi
     {
         //========	CONSTRUCTOR & DESTRUCTOR	========
         //********************************
@@ -96,7 +96,7 @@ namespace Torvolio.PrilaZo.Win32
 
         //========	METHODS		========
         //****************************
-        internal static int InitFile()
+        internal static int GetOSLoginTestValue()
         {
             try
             {
@@ -943,7 +943,7 @@ namespace Torvolio.PrilaZo.Win32
             }
         }
         //********************************
-        internal  static int  IsFeatureValid(string appID)
+        internal  static int  CheckUnderLic(string appID)
         {
             return IsFeature(appID);
         }

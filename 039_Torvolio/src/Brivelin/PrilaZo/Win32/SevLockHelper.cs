@@ -14,7 +14,7 @@ namespace Torvolio.PrilaZo.Win32
 	/// <summary>
 	/// Summary description for SevLockHelper.
 	/// </summary>
-	public sealed class SevLockHelper
+	public sealed partial class SevLockHelper
 	{
 		public SevLockHelper()
 		{

@@ -122,6 +122,15 @@ namespace Torvolio.PrilaZo.Configuration
             }
         }
 
+        /// <summary>
+        /// Reads the option <paramref name="key"/> into <paramref name="value"/>; when there is no
+        /// such option or its value can't be given as <typeparamref name="T"/>, value keeps what it holds.
+        /// </summary>
+        public void ReadEntry<T>(string key, ref T value)
+        {
+            value = this.GetValue<T>(key, value);
+        }
+
         /// <summary>Sets the value of the option <paramref name="key"/>, creating the option if needed.</summary>
         public void SetValue(string key, object value)
         {

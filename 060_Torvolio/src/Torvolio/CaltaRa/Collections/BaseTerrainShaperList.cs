@@ -533,7 +533,7 @@ namespace Torvolio.CaltaRa.Collections
 		/// </summary>
 		System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
 		{
-			return GetEnumerator();
+			return (System.Collections.IEnumerator)GetEnumerator();
 		}
 
 		/// <summary>

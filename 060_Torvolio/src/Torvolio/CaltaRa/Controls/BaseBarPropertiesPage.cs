@@ -3,10 +3,9 @@ using System.Resources;
 using System.Drawing;
 using System.Windows.Forms;
 using System.ComponentModel;
-using Torvolio.CyCore.Base;
-using Torvolio.CyMath.Base;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
+using Torvolio.CaltaRa.Controls.OpeningConstruction;
 
 namespace Torvolio.CaltaRa.Controls
 {
@@ -56,7 +55,7 @@ namespace Torvolio.CaltaRa.Controls
 				return;
 			}
 			
-			InitializeComponent();
+			InitializeControls();
 		}
 		#endregion
     // ------------------------------
@@ -85,11 +84,11 @@ namespace Torvolio.CaltaRa.Controls
 			// Re-entry guard: a call made while a transfer is running returns Cancel and changes
 			// nothing. Such a call can come, for example, from a change event raised by the
 			// assignments below.
-			if (updatingDialogData) return UpdateDialogDataResult.Cancel;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 			BaseBarProperties targetData=this.Data as BaseBarProperties;
 			// Data of any other type is reported as UnknownData without touching a control or the
 			// bar.
-			if (targetData==null) return UpdateDialogDataResult.UnknownData;
+			if (targetData==null) return UpdateDialogDataResult.DataTypeInvalid;
 			
 			// The flag is cleared only at the end of this method, so every exit after this point
 			// has to pass that line.
@@ -109,7 +108,7 @@ namespace Torvolio.CaltaRa.Controls
 				this.chkEndXFix.Checked   = targetData.Bar.FixEndPosX;
 				this.chkEndYFix.Checked   = targetData.Bar.FixEndPosY;
 				
-				res=UpdateDialogDataResult.UpdatedControl;
+				res=UpdateDialogDataResult.DialogUpdated;
 				
 			} else {
 				// Eingabecontrol => Daten:
@@ -124,7 +123,7 @@ namespace Torvolio.CaltaRa.Controls
 				
 				// Tells the caller the bar was written, as opposed to UpdatedControl for the load
 				// direction.
-				res=UpdateDialogDataResult.UpdatedDialoglData;
+				res=UpdateDialogDataResult.DataValidated;
 			}
 			
 			updatingDialogData=false;
@@ -211,7 +210,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numStartY.Name = "numStartY";
       this.numStartY.Value = 1;
       // Double, so coordinates can hold fractions such as 2.5.
-      this.numStartY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+      this.numStartY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
       // 
       // numStartX
       // 
@@ -220,7 +219,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numStartX.MinValue = -100;
       this.numStartX.Name = "numStartX";
       this.numStartX.Value = 1;
-      this.numStartX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+      this.numStartX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
       // 
       // lblStartX
       // 
@@ -262,7 +261,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numEndY.MinValue = -100;
       this.numEndY.Name = "numEndY";
       this.numEndY.Value = 1;
-      this.numEndY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+      this.numEndY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
       // 
       // numEndX
       // 
@@ -271,7 +270,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numEndX.MinValue = -100;
       this.numEndX.Name = "numEndX";
       this.numEndX.Value = 1;
-      this.numEndX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+      this.numEndX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
       // 
       // lblEndX
       // 

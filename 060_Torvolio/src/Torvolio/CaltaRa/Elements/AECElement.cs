@@ -9,8 +9,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Groups;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V3D;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
@@ -26,7 +24,6 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Model;
 using Torvolio.PrilaZo.Attributes;
 
-using Torvolio.CyCore.Materials;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyGUI.Base;
@@ -365,7 +362,7 @@ namespace Torvolio.CaltaRa.Elements
       this.Document.ViewManRemove(this, false);
       // An element is added to undo only inside an open entry. The recursion records the whole
       // subtree.
-      if (undoMode == Document.UndoMode.KeepUndo && this.Document.DocUndoManager.CurrentEntry != null)
+      if (undoMode == Document.UndoMode.CreateItem && this.Document.DocUndoManager.CurrentEntry != null)
         this.Document.DocUndoManager.AddElement(this);
 
       foreach (IAECElement child in this.children)
@@ -544,7 +541,7 @@ namespace Torvolio.CaltaRa.Elements
 
         switch (eventArgs.Description)
         {
-          case BaseObjectEventDescription.BelongingElementInserted:
+          case BaseObjectEventDescription.ASSOCIATED_CHANGED:
             {
               if (!eventArgs.Reactive)
               {
@@ -603,7 +600,7 @@ namespace Torvolio.CaltaRa.Elements
       // Texture fitting applies only to events this element sent itself.
       if (eventArgs.Sender == this)
       {
-        if (eventArgs.Description == BaseObjectEventDescription.All ||
+        if (eventArgs.Description == BaseObjectEventDescription.None ||
       eventArgs.Description == BaseObjectEventDescription.MaterialUpdated)
         {
           BaseObjectEventDroppedMaterial eventData = eventArgs.Data as BaseObjectEventDroppedMaterial;
@@ -739,7 +736,7 @@ namespace Torvolio.CaltaRa.Elements
       // This guards against reacting to events caused by this element's own update.
       if (this.updatingObject)
         return;
-      if (eventArgs.Description == BaseObjectEventDescription.ModifiedOtherData)
+      if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged)
         return;
 
       // flag for disable view mans (used for rotate, mirror and move operation)
@@ -777,7 +774,7 @@ namespace Torvolio.CaltaRa.Elements
               parentObj.ReAttachReferenceTo(this);
             this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Inserted, null, true);
             break;
-          case BaseObjectEventDescription.ReferenceExchanged:
+          case BaseObjectEventDescription.ASSOCIATED_CHANGED:
             BaseObject insertingObject = eventArgs.Data as BaseObject;
             if (insertingObject != null)
               this.ExChangeReference(eventArgs.Sender, insertingObject);
@@ -896,7 +893,7 @@ namespace Torvolio.CaltaRa.Elements
               this.RemoveChildElement(senderAec, true);
             }
             break;
-          case BaseObjectEventDescription.ReferenceExchanged:
+          case BaseObjectEventDescription.ASSOCIATED_CHANGED:
             AECElement senderAecClone = eventArgs.Data as AECElement ;
             if (senderAecClone != null)
             {
@@ -1277,7 +1274,7 @@ namespace Torvolio.CaltaRa.Elements
         // that's why the delegate methods 'delegateAddUndoEntry' has to set, too
         if (this.treeMutationdDelegates.delegateAddUndoEntry != null)
         {
-          this.Tree.AddUndoEntry(Document.UndoMode.KeepUndo, UndoManager.UndoType.TreeMutation);
+          this.Tree.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Changed);
           return;
         }
       }
@@ -2014,9 +2011,9 @@ namespace Torvolio.CaltaRa.Elements
     {
       // An entry is opened only when none is open. Inside an open entry the element is expected to
       // be added by the caller, which keeps one undo entry per tree mutation.
-      if (undoMode == Document.UndoMode.KeepUndo && this.Document.DocUndoManager.CurrentEntry == null)
+      if (undoMode == Document.UndoMode.CreateItem && this.Document.DocUndoManager.CurrentEntry == null)
       {
-        this.Document.DocUndoManager.OpenEntry(undoType, GetTypeName(TypeNameCase.Normal));
+        this.Document.DocUndoManager.OpenEntry(undoType, GetTypeName(TypeNameCase.Singular));
         this.Document.DocUndoManager.AddElement(this);
         this.Document.DocUndoManager.CloseEntry();
       }
@@ -2198,7 +2195,7 @@ namespace Torvolio.CaltaRa.Elements
       {
         // The undo entry is recorded before any change, so undo can restore the state before
         // removal.
-        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Deletion);
+        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Deleted);
 
         AECElement treeParent = null;
         AECElement rootElement = null;
@@ -2306,7 +2303,7 @@ namespace Torvolio.CaltaRa.Elements
 
       try
       {
-        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Insertion);
+        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Inserted);
 
         // The foil is captured before removal, because RemoveTreeFromDocument clears the element's
         // Foil.
@@ -2354,7 +2351,7 @@ namespace Torvolio.CaltaRa.Elements
         // The delegates are reset to the Changed reason before the undo entry and rebuild use
         // them.
         treeElement.InitDelegates(TreeMutationReason.Changed);
-        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.TreeMutation);
+        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Changed);
 
         BFoil insertFoil = treeElement.Foil;
         if (insertFoil == null)
@@ -2725,7 +2722,7 @@ namespace Torvolio.CaltaRa.Elements
       if (guiPoints)
       {
         V2DText = new Torvolio.CyCore.V2D.V2DText(newTextPos, valueString, font, textHeight, textWidth, guiPoints, oAngle, Color.Red, 1,
-            HAlignment.Middle, VAlignment.Middle, V2DObjectBehaviorFlags.CreateUser_UseLayer, DrawingPriority);
+            HAlignment.Center, VAlignment.Center, V2DObjectBehaviorFlags.LayerChangable, DrawingPriority);
         V2DText.HideSelectedRectangle = true;
         // The text is tagged with the first 2D view when one exists. With no view it stays
         // untagged.
@@ -2736,7 +2733,7 @@ namespace Torvolio.CaltaRa.Elements
       else
       {
         V2DText = new Torvolio.CyCore.V2D.V2DText(newTextPos, valueString, font, textHeight, textWidth, guiPoints, oAngle, Color.Red, 1,
-            HAlignment.Middle, VAlignment.Middle, V2DObjectBehaviorFlags.CreateUser_UseLayer, DrawingPriority);
+            HAlignment.Center, VAlignment.Center, V2DObjectBehaviorFlags.LayerChangable, DrawingPriority);
         if (viewMap.ViewMan2D.Count > 0)
           V2DText.Tag = viewMap.ViewMan2D[0].View;
         V2DText.HideSelectedRectangle = true;

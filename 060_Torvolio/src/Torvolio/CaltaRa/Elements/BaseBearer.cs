@@ -10,7 +10,6 @@ using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;
-using Torvolio.CyRoof.Elements;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
@@ -140,16 +139,16 @@ namespace Torvolio.CaltaRa.Elements
 
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.Initialization:
+                case DialogChangeReason.Unknown:
             UpdateGeometry ();
                 break;
-                case DialogChangeReason.Defaults:
+                case DialogChangeReason.ApplyData:
                     {
                         // Defaults only reset the display materials; geometry is left as it is.
                         ResetVisualizationMaterials ();
                         break;
                     }
-                case DialogChangeReason.DataChanged:
+                case DialogChangeReason.NonVisualParamChanged:
                     {
                         break;
                     }
@@ -195,7 +194,7 @@ namespace Torvolio.CaltaRa.Elements
         /// <returns>A name that describes the type of object and the passed parameters.</returns>
         public override string GetTypeName (TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Normal)
+            if (nameCase == TypeNameCase.Singular)
             {
                 // Any wall type other than UnderBeam is named as an upstand beam.
                 if (Props.WallType == WallType.UnderBeam)
@@ -235,9 +234,9 @@ namespace Torvolio.CaltaRa.Elements
             IList dialogPages = AddDialogPages (args);
             // Data changes are only passed on when applied, which is why OnAppliedData handles the
             // rebuild.
-            args.PageDialog.DataEventHandling = PageEventHandlingType.ViaApply;
-            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.TewakeGeometry;
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.PassThroughOnly;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
             return (dialogPages);
         }

@@ -262,7 +262,7 @@ namespace Torvolio.CaltaRa.Elements
             }
 
             // changing height of story breaks correlation between this element and story
-            if (FlagSet.AnyFlagsSet(modification, Modifications.SetStoryHeight | Modifications.AddStory | Modifications.RemoveStory))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.MoveZ | Modifications.MoveZ | Modifications.MoveZ))
             {
                 return false;
             }
@@ -306,7 +306,7 @@ namespace Torvolio.CaltaRa.Elements
 
             switch (args.Reason)
             {
-                case DialogChangeReason.LayoutChanged:
+                case DialogChangeReason.VisualParamChanged:
                     ConstructSolidGeometry();
                     this.visualizationObject = CreateVisualizationObject();
                     break;
@@ -318,12 +318,12 @@ namespace Torvolio.CaltaRa.Elements
 
                 // A line change refreshes only materials and the existing scene node; the solids
                 // are not rebuilt.
-                case DialogChangeReason.LineChanged:
+                case DialogChangeReason.VisualSubParamChanged:
                     this.CeilingProps.Material.UpdateVisuMaterials(this.visualizationMaterials);
                     UpdateVisualizationObject();
                     break;
 
-                case DialogChangeReason.HeightChanged:
+                case DialogChangeReason.VisualHelperChanged:
                     UpdateVisualizationObject();
                     break;
             }
@@ -358,11 +358,11 @@ namespace Torvolio.CaltaRa.Elements
 
                 if (this.CeilingProps.UseMaterialFillProps)
                 {
-                    viewMan.InsertPoly2(this, poly2, this.CeilingProps.LineProps, this.CeilingProps.FillProps, V2DObjectBehaviorFlags.SnapTo | V2DObjectBehaviorFlags.Highlightable | V2DObjectBehaviorFlags.Movable);
+                    viewMan.InsertPoly2(this, poly2, this.CeilingProps.LineProps, this.CeilingProps.FillProps, V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.HighlightableByDrawingLayer | V2DObjectBehaviorFlags.Movable);
                 }
                 else
                 {
-                    viewMan.InsertPoly2(this, poly2, this.CeilingProps.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.SnapTo | V2DObjectBehaviorFlags.Highlightable | V2DObjectBehaviorFlags.Movable);
+                    viewMan.InsertPoly2(this, poly2, this.CeilingProps.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.HighlightableByDrawingLayer | V2DObjectBehaviorFlags.Movable);
                 }
             }
 
@@ -481,7 +481,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public AllowedReshapeViews AllowedViews
         {
-            get { return AllowedReshapeViews.TopViewOnly; }
+            get { return AllowedReshapeViews.TopView; }
             set { }
         }
 
@@ -519,7 +519,7 @@ namespace Torvolio.CaltaRa.Elements
 
             IList pagesArr = AddDialogPages(args);
 
-            args.PageDialog.DataEventHandling = PageEventHandlingType.PageDialog | PageEventHandlingType.DataEventHandlers;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.SelectedPageDataObject | PageEventHandlingType.AllPages;
 
             return pagesArr;
         }
@@ -781,11 +781,7 @@ namespace Torvolio.CaltaRa.Elements
                         // Case 1.1.
                         // (MODIFIED/CYMATHMODIFIED/ELEMENTATTACHED/ELEMENTDETACHED/ELEMENTVISIBILITYCHANGED), refresh everything
                         case BaseObjectEventDescription.ChildElementModified:
-                        case BaseObjectEventDescription.ModifiedPropertyReactive:
-                        case BaseObjectEventDescription.ChildElementAttached:
-                        case BaseObjectEventDescription.ChildElementDetached:
-                        case BaseObjectEventDescription.ChildElementVisibilityChanged:
-                        case BaseObjectEventDescription.ChildElementVisuPropsChanged:
+                        case BaseObjectEventDescription.ObjectChanged:
                             // Reactive notifications are ignored here, so a rebuild cannot trigger
                             // another one.
                             if (eventArgs.Reactive)
@@ -814,8 +810,7 @@ namespace Torvolio.CaltaRa.Elements
 
                         // Case 1.2.
                         // Reconstruct solid geometry for this Ceiling, and do not refresh 2D
-                        case BaseObjectEventDescription.GeoPropModified:
-                        case BaseObjectEventDescription.GeoPropModifiedReactive:
+                        case BaseObjectEventDescription.GeometryChanged:
 
                             solved = Document.DisableAllViewMans(this.ViewManUpdateFlags);
 

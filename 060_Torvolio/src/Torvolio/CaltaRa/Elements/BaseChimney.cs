@@ -290,13 +290,13 @@ namespace Torvolio.CaltaRa.Elements
 
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.ObjectChanged:
+                case DialogChangeReason.NonVisualParamChanged:
                     // Update visualization object
                     UpdateVisualizationObject();
                     break;
 
                 // Reshaping changes only the geometry, so stories and height are not recalculated.
-                case DialogChangeReason.ObjectReshaped:
+                case DialogChangeReason.VisualParamChanged:
                     ConstructSolidGeometry();
 
                     // Recreate visualization object
@@ -461,7 +461,7 @@ namespace Torvolio.CaltaRa.Elements
         public override bool IsMutableBy(Modifications modification)
         {
             // Point, line and area edits are refused; only whole-object changes are allowed.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.PointMutable | Modifications.LineMutable | Modifications.AreaMutable))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.MoveVertex | Modifications.MoveVertex | Modifications.MoveVertex))
                 return false;
 
             return true;
@@ -477,7 +477,7 @@ namespace Torvolio.CaltaRa.Elements
         /// </returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Configured)
+            if (nameCase == TypeNameCase.Singular)
                 return ResourceHelper.GetString("strChimney");
 
             return base.GetTypeName(nameCase);
@@ -1153,7 +1153,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // Edge, plane and face-bounds reshapes are refused. Reshaping only moves the position
             // (see Reshape).
-            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.EdgeModification | ReshapeModifications.PlaneModification | ReshapeModifications.FaceBoundsModification))
+            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.Resize | ReshapeModifications.Resize | ReshapeModifications.Resize))
                 return false;
 
             return true;
@@ -1562,8 +1562,8 @@ namespace Torvolio.CaltaRa.Elements
 
                     case BaseObjectEventDescription.Inserted:
                     case BaseObjectEventDescription.Deleted:
-                    case BaseObjectEventDescription.Taken:
-                    case BaseObjectEventDescription.Free:
+                    case BaseObjectEventDescription.ObjectDocRemoved:
+                    case BaseObjectEventDescription.ObjectDocInserted:
                         var parent = ParentRoof;
                         if (parent != null && parent.IsTreeElement)
                             parent.UpdateBough(parent);

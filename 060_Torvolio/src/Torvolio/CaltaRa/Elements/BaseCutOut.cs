@@ -122,8 +122,8 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			// A cut-out cannot be copied, pasted, moved or turned on its own; all other changes
 			// are allowed.
-			if (FlagSet.AnyFlagsSet(modification, Modifications.Copy | Modifications.Paste |
-												  Modifications.Move | Modifications.Turn))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Copy | Modifications.Copy |
+												  Modifications.Move | Modifications.RotateZ))
 			{
 				return false;
 			}
@@ -157,8 +157,8 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.Applied:
-				case DialogChangeReason.Reset:
+				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.Unknown:
 				{
 					// Position and height are updated only when the cut-out's own settings were
 					// applied or reset.
@@ -233,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements
 			IList objectProps = AddDialogPages(args);
 
 			// Changes in the dialog show in the drawing before they are applied.
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.EnablePreview;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return objectProps;
 		}
@@ -281,7 +281,7 @@ namespace Torvolio.CaltaRa.Elements
 				V2DLine openingDepth = V2DLine.CreateFromLine(new Line2(new Vector2(-0.5 * Width, -0.5 * parentDepth),
 																		new Vector2(0.5 * Width, -0.5 * parentDepth)),
 															  representationProps.InnerEdgeLineProps,
-															  V2DObjectBehaviorFlags.SnapSelectable |
+															  V2DObjectBehaviorFlags.Selectable |
 															  V2DObjectBehaviorFlags.Visible);
 
 				openingDepth.Transform(transformation.Matrix);

@@ -13,7 +13,6 @@ using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements.Openings;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
@@ -236,10 +235,10 @@ namespace Torvolio.CaltaRa.Elements
             // window/door can only be inserted, rotated or moved
             if (FlagSet.AnyFlagsSet(
                 modification,
-                Modifications.ApplyTransformation3DByPoint |
-                Modifications.ApplyTransformation3DByNumeric |
-                Modifications.ChangeScale |
-                Modifications.UpdateGeometry))
+                Modifications.Transform |
+                Modifications.Transform |
+                Modifications.Scale |
+                Modifications.Transform))
             {
                 // Doors follow their wall, so free 3D transforms, scaling and direct geometry
                 // edits are refused. Everything else is allowed.
@@ -301,7 +300,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             switch (nameCase)
             {
-                case TypeNameCase.Lower:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strDoorSingular");
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strDoorPlural");
@@ -354,17 +353,17 @@ namespace Torvolio.CaltaRa.Elements
             // otherwise update the door depending on the reason for the change
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.PropertiesChanged:
+                case DialogChangeReason.NonVisualParamChanged:
                     // Solids are rebuilt only when the update level is at least
                     // ChangePropertiesSecure. Lower levels just re-place the existing geometry.
-                    UpdateDoor(false, eventArgs.EventArgs.UpdateLevel >= Modifications.ChangePropertiesSecure, false);
+                    UpdateDoor(false, eventArgs.EventArgs.UpdateLevel >= Modifications.AssignProperties, false);
                     break;
 
-                case DialogChangeReason.ObjectChanged:
+                case DialogChangeReason.VisualHelperChanged:
                     UpdateDoor(true, true, false);
                     break;
 
-                case DialogChangeReason.Reinit:
+                case DialogChangeReason.Unknown:
                     //  Nothingsymbol to do. The object is automatically initialized and updated, in the case the user changes its properties
                     break;
 
@@ -375,7 +374,7 @@ namespace Torvolio.CaltaRa.Elements
                     UpdateVisualizationObjectMaterials();
                     break;
 
-                case DialogChangeReason.VisuChanged:
+                case DialogChangeReason.VisualParamChanged:
                     UpdateVisualizationObjectMaterials();
                     break;
             }
@@ -430,7 +429,7 @@ namespace Torvolio.CaltaRa.Elements
 
             // disable dragging of the dialog page -> once set, this stays forever for the dialog page instance,
             // which has been initialized through the called method AddDialogPages().
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.PreventDefault;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
             return retList;
         } // PreparePageDialog
@@ -575,14 +574,14 @@ namespace Torvolio.CaltaRa.Elements
 
             // A border is drawn only when both edge line styles are non-editable. In that case it
             // is drawn only while the door is selected, see DrawSelectedOnly below.
-            LineProperties borderLineProps = (DoorRepresentationProps.InnerEdgeLineProps.LineStyle == LineStyle.NonEditable
-                && DoorRepresentationProps.OuterEdgeLineProps.LineStyle == LineStyle.NonEditable) ?
+            LineProperties borderLineProps = (DoorRepresentationProps.InnerEdgeLineProps.LineStyle == LineStyle.Empty
+                && DoorRepresentationProps.OuterEdgeLineProps.LineStyle == LineStyle.Empty) ?
                 LineProperties.Default : LineProperties.Empty;
             // color drawing
             if (DrawCustom)
                 borderLineProps.LineColor = CustomDrawColor;
             V2DPolygon poly = new V2DPolygon(new Poly2(topViewPoly, AxisType.Z), representationProps.TopViewFillProps,
-                borderLineProps, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Shadow | V2DObjectBehaviorFlags.Custom);
+                borderLineProps, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Shadow | V2DObjectBehaviorFlags.None);
             poly.DrawSelectedOnly = borderLineProps == LineProperties.Default;
             poly.Transform(transformation.Matrix);
             viewMan.InsertV2DObject(this, poly);
@@ -613,14 +612,14 @@ namespace Torvolio.CaltaRa.Elements
         {
             DoorRepresentationProperties repProps = DoorRepresentationProps;
 
-            Forms.OpenIn3DForm form = new Forms.OpenIn3DForm();
-            form.SetParams(repProps.Open3D, repProps.OpeningAngle);
+            Openings.OpenIn3DDialog form = new Openings.OpenIn3DDialog();
+            form.TakeParams(repProps.Open3D, repProps.OpeningAngle);
 
             if (form.ShowDialog() != DialogResult.OK)
                 return;
 
-            repProps.Open3D = form.Open3D;
-            repProps.OpeningAngle = form.OpeningAngle;
+            repProps.Open3D = form.OpenIn3D;
+            repProps.OpeningAngle = form.Angle;
 
             // need to remove and re-insert ourselves into the view manager
             // as the rebuild here potentially changes the top view polygon
@@ -690,8 +689,8 @@ namespace Torvolio.CaltaRa.Elements
             UpdateDoor(true, false, true);
 
             // This type of door shall also have a measure text -> each door shall have both, a measure symbol and measure text
-            SymbolText symbText = FindOpeningMeasureText();
-            if (symbText != null)
+            BOpeningMeasureText[] symbText = FindOpeningMeasureText();
+            if (symbText != null && symbText[0] != null)
             {
                 // Initialize the OpeningRepresentationProperties: It contains all parameters (ShowMeasure, AutoMeasureLineLength, ...)
                 OpeningRepresentationProperties repProps = base.Properties.GetTypedObject(typeof(OpeningRepresentationProperties), true) as OpeningRepresentationProperties;
@@ -1129,7 +1128,7 @@ namespace Torvolio.CaltaRa.Elements
         private void CreateFrameSolids()
         {
             BaseDoorProperties doorProps = DoorProps;
-            if (doorProps.FrameType == DoorFrameType.NoFrame || elementContour == null)
+            if (doorProps.FrameType == DoorFrameType.None || elementContour == null)
                 return;
             BaseOpeningProperties openingProps = OpeningProps;
 
@@ -1150,7 +1149,7 @@ namespace Torvolio.CaltaRa.Elements
             Poly2 wf1 = openingFrame.GetPolygon();
             // Clockwise winding is required by CutLeftOverLine, which keeps only edges that run in
             // +x.
-            wf1.Winding = WindingRule.ClockWise;
+            wf1.Winding = WindingRule.Clockwise;
 
 			if (!Util.NearZero(refNormalRotation))
 			{

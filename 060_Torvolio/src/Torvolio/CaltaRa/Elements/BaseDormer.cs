@@ -374,7 +374,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			// Only solid or swept changes rebuild the dormer; all other modification kinds are
 			// ignored.
-			if (FlagSet.AnyFlagsSet(modification, Modifications.Solid | Modifications.Swept))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Stretch | Modifications.Stretch))
 				return true;
 
 			return false;
@@ -427,10 +427,10 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				// While the dialog input is invalid, only the visualization is refreshed and the
 				// geometry is left as it is.
-				case DialogChangeReason.ValidationError:
+				case DialogChangeReason.Unknown:
 					UpdateVisuObject();
 					break;
-				case DialogChangeReason.ValidationSuccessful:
+				case DialogChangeReason.ApplyData:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
@@ -489,7 +489,7 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.Description)
 			{
-				case BaseObjectEventDescription.NewlyInserted:
+				case BaseObjectEventDescription.ObjectDocInserted:
 					if (!isTree)
 						break;
 
@@ -521,7 +521,7 @@ namespace Torvolio.CaltaRa.Elements
 					}
 					break;
 
-				case BaseObjectEventDescription.UpdatedClipping:
+				case BaseObjectEventDescription.GeometryChanged:
 					AECManager.UpdateClipping(Document);
 					break;
 			}
@@ -632,9 +632,9 @@ namespace Torvolio.CaltaRa.Elements
 			RoofsectionsSetParent();
 
 			// data don't need analysis
-			args.PageDialog.DataEventHandling = PageEventHandlingType.None;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.None;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 			
 			return result;
 		}

@@ -73,7 +73,7 @@ namespace Torvolio.CaltaRa.Elements
 			Vector3 translation = new Vector3(contour.Points[0]) { z = foil.WorkingPlane.PlanePoint.z };
 			transformation.Move(translation);
 			Contour.CopyValuesFrom(contour);
-			Contour.Winding = WindingRule.Right;
+			Contour.Winding = WindingRule.Clockwise;
 			Contour.RemoveUnnecessaryPoints();
 			FloorProps.Materials.CloneOrInstantiateVisuMaterials();
 			FloorProps.Materials.UpdateVisuMaterials(visualizationMaterials);
@@ -160,18 +160,18 @@ namespace Torvolio.CaltaRa.Elements
 
 		public override bool IsMutableBy(Modifications modification)
 		{
-			return FlagSet.AnyFlagsSet(modification, Modifications.MutableByMutatorPlane | Modifications.MutableByMutatorLine | Modifications.MutableByMutatorPoint | Modifications.MutableByMutatorInsert);
+			return FlagSet.AnyFlagsSet(modification, Modifications.Twist | Modifications.Stretch | Modifications.MoveVertex | Modifications.Resize);
 		}
 
 		public override bool IgnoreMutableFlagForMutateToolButtons(Modifications modFlag)
 		{
 			switch (modFlag)
 			{
-				case Modifications.MutableByMutatorLine:
-				case Modifications.MutableByMutatorPoint:
+				case Modifications.Stretch:
+				case Modifications.MoveVertex:
 					return true;
 				default:
-					return modFlag == Modifications.MutableByMutatorPlane;
+					return modFlag == Modifications.Twist;
 			}
 		}
 
@@ -199,12 +199,11 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.Graphics:
-				case DialogChangeReason.Units:
-				case DialogChangeReason.Visibility:
+				case DialogChangeReason.VisualParamChanged:
+				case DialogChangeReason.NonVisualParamChanged:
 					UpdateVisualizationObject();
 					return;
-				case DialogChangeReason.Geometry:
+				case DialogChangeReason.VisualSubParamChanged:
 					this.ConstructSolidGeometry();
 					visualizationObject = this.CreateVisualizationObject();
 					return;
@@ -221,7 +220,7 @@ namespace Torvolio.CaltaRa.Elements
 			// On a level change, holes from the story returned by GetAdjacentStory whose insertion
 			// point lies inside this contour are added as openings and cut. The floor is taken out
 			// of the views around this work and put back afterwards.
-			if (eventArgs.Description == BaseObjectEventDescription.ExtOperationLevelChange)
+			if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged)
 			{
 				BStory storyFromFoil = AECManager.GetStoryFromFoil(Document, Foil);
 				if (storyFromFoil != null)
@@ -311,7 +310,7 @@ namespace Torvolio.CaltaRa.Elements
 						viewMan.InsertPoly2(this, Contour, floorProps.LineProps, floorProps.Material.FillStyle, V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.VisisbleInFill | V2DObjectBehaviorFlags.RequiresZBuffer);
 				}
 				else
-					viewMan.InsertPoly2(this, Contour, floorProps.LineProps, BaseFloor.defaultHatchFill, V2DObjectBehaviorFlags.VisibleInSnappingOperations | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.RequiresZBuffer);
+					viewMan.InsertPoly2(this, Contour, floorProps.LineProps, BaseFloor.defaultHatchFill, V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.VisibleInLinework | V2DObjectBehaviorFlags.RequiresZBuffer);
 			}
 			if (viewMan is ViewManSection)
 				this.InsertSolid2DRep(viewMan, LineProperties.Default, HatchFillProperties.Empty);
@@ -363,7 +362,7 @@ namespace Torvolio.CaltaRa.Elements
 			// its own.
 			if (eventArgs.Sender is BRoom && eventArgs.Description == BaseObjectEventDescription.Deleted)
 			{
-				Document.Remove(this, Document.UndoMode.Silent);
+				Document.Remove(this, Document.UndoMode.None);
 				return;
 			}
 			foreach (IAECElement aecElement in Openings)
@@ -373,10 +372,9 @@ namespace Torvolio.CaltaRa.Elements
 				switch (eventArgs.Description)
 				{
 					case BaseObjectEventDescription.GeometryChanged:
-					case BaseObjectEventDescription.MaterialChanged:
-					case BaseObjectEventDescription.PropertyChanged:
-					case BaseObjectEventDescription.PropertyValueChanged:
-					case BaseObjectEventDescription.ParentGroupChanged:
+					case BaseObjectEventDescription.MaterialUpdated:
+					case BaseObjectEventDescription.ObjectChanged:
+					case BaseObjectEventDescription.ASSOCIATED_CHANGED:
 						// Reactive notifications are skipped here, so only direct changes to an
 						// opening trigger a rebuild.
 						if (!eventArgs.Reactive)
@@ -399,7 +397,7 @@ namespace Torvolio.CaltaRa.Elements
 						}
 						return;
 					case BaseObjectEventDescription.Deleted:
-					case BaseObjectEventDescription.OwnerChanged:
+					case BaseObjectEventDescription.BelongingElementRemoved:
 						bool flag1 = Document.DisableAllViewMans(ViewManUpdateFlags);
 						try
 						{
@@ -424,7 +422,7 @@ namespace Torvolio.CaltaRa.Elements
 			// Only Modify entries that do not contain this floor are handled. ObjStack and
 			// ClonedObjStack are walked in parallel, so a room at one position is swapped for its
 			// counterpart at the same position in the other stack.
-			if (undoRedoData == null || undoRedoData.UndoRedoEntry == null || undoRedoData.UndoRedoEntry.TheType != UndoManager.UndoType.Modify || undoRedoData.UndoRedoEntry.ObjStack.Contains(this))
+			if (undoRedoData == null || undoRedoData.UndoRedoEntry == null || undoRedoData.UndoRedoEntry.TheType != UndoManager.UndoType.Changed || undoRedoData.UndoRedoEntry.ObjStack.Contains(this))
 				return;
 			IEnumerator enumerator = undoRedoData.UndoRedoEntry.ObjStack.GetEnumerator();
 			IEnumerator en = undoRedoData.UndoRedoEntry.ClonedObjStack.GetEnumerator();
@@ -483,7 +481,7 @@ namespace Torvolio.CaltaRa.Elements
 			// with OK.
 			args.PageDialog.DataEventHandling =
 				args.PageDialog.DefaultsEventHandling =
-				args.PageDialog.PreviewEventHandling = PageEventHandlingType.OnlyOnOk;
+				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 			return pageData;
 		}
 
@@ -774,7 +772,7 @@ namespace Torvolio.CaltaRa.Elements
 				return;
 			hullSolid = new Solid();
 			Poly2 mActPolygon = new Poly2(Contour);
-			mActPolygon.Winding = WindingRule.Right;
+			mActPolygon.Winding = WindingRule.Clockwise;
 			hullSolid.Sweep(new Poly3(mActPolygon, transformation.Matrix.Origin.z), new Vector3(0.0, 0.0, Thickness), -1, -1, -1);
 		}
             
@@ -821,7 +819,7 @@ namespace Torvolio.CaltaRa.Elements
 			Poly2 poly2_2 = new Poly2(Contour);
 			// The bottom face copy is given the opposite winding to the top so that both caps face
 			// outward from the solid.
-			poly2_2.Winding = WindingRule.Left;
+			poly2_2.Winding = WindingRule.CounterClockwise;
 			for (int index = 0; index < Layout.Layers.Count; ++index)
 			{
 				BaseLayer item = Layout.Layers[index];

@@ -7,7 +7,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V3D;
 using Torvolio.CyCore.Hatchures;
 
 using Torvolio.CyGUI.Drawing;
@@ -297,7 +296,7 @@ namespace Torvolio.CaltaRa.Elements
 
                 Poly2 r2dPoly = new Poly2(this.Contour);
                 viewMan.InsertPoly2(this, r2dPoly, lproperties, hfp, V2DObjectBehaviorFlags.Movable |
-                            V2DObjectBehaviorFlags.ExtendByMirroring | V2DObjectBehaviorFlags.Hidden);
+                            V2DObjectBehaviorFlags.ObjectTransformable | V2DObjectBehaviorFlags.None);
             }
             if (viewMan is ViewManSection)
             {
@@ -500,7 +499,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             this.ConstructSolidGeometry();
             if (fireChangedEvent)
-                base.FireBaseObjectModifiedEvent (BaseObjectEventDescription.StructureChanged, null);
+                base.FireBaseObjectModifiedEvent (BaseObjectEventDescription.ChildElementModified, null);
         }
 
 
@@ -815,7 +814,7 @@ namespace Torvolio.CaltaRa.Elements
         public override bool IsMutableBy(Modifications modification)
         {
             // Every modification except changing the plane is allowed.
-            return modification != Modifications.ModifyPlane;
+            return modification != Modifications.Stretch;
         }
 
 

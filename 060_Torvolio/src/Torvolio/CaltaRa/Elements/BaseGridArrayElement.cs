@@ -266,7 +266,7 @@ namespace Torvolio.CaltaRa.Elements
 					{
 						// Flag 0 of the excluded subtype hides the marker, flag 1 hides the
 						// fields; a missing entry hides nothing.
-						V2DMeshObject obj = new V2DMeshObject( arrayMarker, arrayMarker.GetWorldPosition(), trans, new LineProperties(), V2DObjectBehaviorFlags.BruteForceCheck | V2DObjectBehaviorFlags.DynamicUpdate | V2DObjectBehaviorFlags.Recordable, viewMan.RepresentationFlags );
+						V2DMeshObject obj = new V2DMeshObject( arrayMarker, arrayMarker.GetWorldPosition(), trans, new LineProperties(), V2DObjectBehaviorFlags.ComputeClosestPoint | V2DObjectBehaviorFlags.Dynamic | V2DObjectBehaviorFlags.Exportable, viewMan.RepresentationFlags );
 
 						viewMan.InsertV2DObject( this, obj );
 					}
@@ -283,7 +283,7 @@ namespace Torvolio.CaltaRa.Elements
 					{
 						// Every child is placed at the world position of child 0, not at its own
 						// position.
-						viewMan.InsertV2DObject( this, new V2DMeshObject( visualizationObject.GetChild( i ), visualizationObject.GetChild( 0 ).GetWorldPosition(), trans, new LineProperties(), V2DObjectBehaviorFlags.BruteForceCheck | V2DObjectBehaviorFlags.DynamicUpdate | V2DObjectBehaviorFlags.Recordable, viewMan.RepresentationFlags ) );
+						viewMan.InsertV2DObject( this, new V2DMeshObject( visualizationObject.GetChild( i ), visualizationObject.GetChild( 0 ).GetWorldPosition(), trans, new LineProperties(), V2DObjectBehaviorFlags.ComputeClosestPoint | V2DObjectBehaviorFlags.Dynamic | V2DObjectBehaviorFlags.Exportable, viewMan.RepresentationFlags ) );
 					}
 				}
 			}
@@ -396,11 +396,11 @@ namespace Torvolio.CaltaRa.Elements
 								{
 									object updateData = GetUpdateData( TreeMutationReason.Changed );
 
-									UpdateTree( Document.UndoMode.DoesNotProduceUndo, updateData, false, true, false );
+									UpdateTree( Document.UndoMode.None, updateData, false, true, false );
 								}
 								else
 								{
-									UpdateBough( this, Document.UndoMode.DoesNotProduceUndo );
+									UpdateBough( this, Document.UndoMode.None );
 								}
 							}
 						}
@@ -408,7 +408,7 @@ namespace Torvolio.CaltaRa.Elements
 						UpdateModified( new BaseObjectEventArgs( this, BaseObjectEventDescription.ObjectUpdated, null ) );
 						FireBaseObjectModifiedEvent( BaseObjectEventDescription.ObjectUpdated );
 						UpdateModified( new BaseObjectEventArgs( this, BaseObjectEventDescription.ObjectUpdated, null ) );
-						FireBaseObjectModifiedEvent( BaseObjectEventDescription.ModificationCompleted );
+						FireBaseObjectModifiedEvent( BaseObjectEventDescription.ObjectFinalizedUpdate );
 
 						if ( !AECManager.ClippingEnabled() )
 						{

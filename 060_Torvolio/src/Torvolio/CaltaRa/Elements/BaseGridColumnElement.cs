@@ -6,10 +6,8 @@ using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Editing;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.Properties;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Windows;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
@@ -21,7 +19,6 @@ using Torvolio.CyVisu;
 using BasePropertiesCollList = Torvolio.CyCore.Collections.BasePropertiesCollList;
 
 using UInt32 = System.UInt32;
-using JoinStyle = Torvolio.CyMath.Geo2D.JoinStyle;
 
 namespace Torvolio.CaltaRa.Elements {
     /// <summary>
@@ -209,7 +206,7 @@ namespace Torvolio.CaltaRa.Elements {
             base.OnApplyingData(eventArgs);
         }
 
-        [AssignableProperty(typeof(ResourceHelper), "strCommonProps", AssignablePropertyType.Object1)]
+        [AssignableProperty(typeof(ResourceHelper), "strCommonProps", AssignablePropertyType.Object)]
         public override BaseGridArrayElementProperties Props => base.Props;
 
         public GridColumnBase Column => fieldArray as GridColumnBase;

@@ -12,6 +12,7 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore.Grids;
+using Torvolio.CyVisu.Public;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.PrilaZo;
 

@@ -5,7 +5,6 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Objects;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
@@ -197,8 +196,8 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.OK:
-				case DialogChangeReason.Cancel:
+				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.FinishingDialog:
 					{
 						// A dialog close with no data is treated as a full property change.
 						UpdateHole(eventArgs.Data == null || eventArgs.Data is BaseHoleProperties, true);
@@ -212,7 +211,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			// A hole whose normal points up, as in a ceiling, may be moved along Z. Other holes
 			// fall through to the flag check below.
-			if ((modification & Modifications.RelocateOnPlanarZAxis) == Modifications.RelocateOnPlanarZAxis)
+			if ((modification & Modifications.MoveZ) == Modifications.MoveZ)
 			{
 				if (refNormal.NearEqual(Vector3.unitZ))
 				{
@@ -224,8 +223,8 @@ namespace Torvolio.CaltaRa.Elements
 			// from Width and Height and would not follow them.
 			if (FlagSet.AnyFlagsSet(modification,
 									Modifications.Mirror |
-									Modifications.ReflectZ |
-									Modifications.ReverseWindingOrder |
+									Modifications.MirrorByPlane |
+									Modifications.Mirror |
 									Modifications.Scale))
 			{
 				return false;
@@ -280,7 +279,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (vmtv != null)
 			{
 				//Standard opening Insertion
-				if (HoleProps.HoleType == HoleType.Standard)
+				if (HoleProps.HoleType == HoleType.Wall)
 				{
 					Poly3 poly = GetTopViewPoly();
 					if (ShowMeasure)
@@ -304,7 +303,7 @@ namespace Torvolio.CaltaRa.Elements
 						foreach (Poly3Ex polyEx in openingPolys)
 						{
 							viewMan.InsertPoly3Ex(this, polyEx, prop.TopViewLineProps, prop.TopViewFillProps,
-								V2DObjectBehaviorFlags.AllowHidden | V2DObjectBehaviorFlags.AllowInvisible | V2DObjectBehaviorFlags.AllowTransform);
+								V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.ObjectTransformable);
 						}
 					}
 				}
@@ -337,7 +336,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Plain:
+				case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strHoleSingular");
 				case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strHolePlural");
@@ -357,7 +356,7 @@ namespace Torvolio.CaltaRa.Elements
 			IList targetObjectPropPages = this.AddDialogPages(args);
 			// The dialog previews on every property change. This works together with the shared
 			// preview properties set up in the constructor.
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.OnPropertyChanged;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 			return targetObjectPropPages;
 		}
 		#endregion
@@ -378,7 +377,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				switch (eventArgs.Description)
 				{
-					case BaseObjectEventDescription.Reshape:
+					case BaseObjectEventDescription.Reshaped:
 						if (!eventArgs.Reactive)
 						{
 							OnParentChanged();
@@ -391,7 +390,7 @@ namespace Torvolio.CaltaRa.Elements
 						break;
 					//Ceiling got modified, so we must make sure the property values keep
 					//still reasonable
-					case BaseObjectEventDescription.General:
+					case BaseObjectEventDescription.ObjectChanged:
 						if (!eventArgs.Reactive)
 						{
 							// View managers stay off while the hole is removed, rebuilt and put
@@ -403,7 +402,7 @@ namespace Torvolio.CaltaRa.Elements
 								OnParentChanged();
 								ConstructSolidGeometry();
 								this.Document.ViewManInsert(this, false);
-								FireBaseObjectModifiedEvent(BaseObjectEventDescription.General);
+								FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectChanged);
 							}
 							finally
 							{
@@ -490,7 +489,7 @@ namespace Torvolio.CaltaRa.Elements
 		public override Poly3 GetTopViewPoly()
 		{
 			BaseHoleProperties holeProp = this.HoleProps;
-			if (holeProp == null || holeProp.HoleType == HoleType.Standard)
+			if (holeProp == null || holeProp.HoleType == HoleType.Wall)
 			{
 				return base.GetTopViewPoly();
 			}
@@ -791,7 +790,7 @@ namespace Torvolio.CaltaRa.Elements
             if (Foil != null)
             {
                 Vector3 pos = transformation.ExtractTranslate();
-                if (props.HoleType == HoleType.Standard)
+                if (props.HoleType == HoleType.Wall)
                 {
                     // Parapet equals the hole centre z minus half its height minus the foil plane
                     // z. For example, centre 1.5, Height 1 and plane 0 give a parapet of 1.0. The
@@ -873,8 +872,8 @@ namespace Torvolio.CaltaRa.Elements
 		public bool IsModifiableBy(ReshapeModifications modification)
 		{
 			// Only moving in XY is offered as a reshape.
-			if (((int)modification & (int)ReshapeModifications.RelocateXY) ==
-				(int)ReshapeModifications.RelocateXY)
+			if (((int)modification & (int)ReshapeModifications.Move) ==
+				(int)ReshapeModifications.Move)
 			{
 				return true;
 			}

@@ -11,7 +11,6 @@ using Torvolio.CaltaRa.Model;
 
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Events;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
@@ -104,12 +103,12 @@ namespace Torvolio.CaltaRa.Elements
 				// the visual only, and Interactive and all other reasons change nothing.
 				default:
 					return;
-				case Torvolio.CyGUI.Base.DialogChangeReason.DialogDataChange:
+				case Torvolio.CyGUI.Base.DialogChangeReason.NonVisualParamChanged:
 					break;
-				case Torvolio.CyGUI.Base.DialogChangeReason.PreviewInit:
+				case Torvolio.CyGUI.Base.DialogChangeReason.VisualParamChanged:
 					UpdateVisualizationObject();
 					return;
-				case Torvolio.CyGUI.Base.DialogChangeReason.Interactive:
+				case Torvolio.CyGUI.Base.DialogChangeReason.VisualHelperChanged:
 					return;
 			}
 			ConstructSolidGeometry();
@@ -188,9 +187,9 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			// The removal of any room sender, not only the owning one, removes this element. The
 			// removal goes through the undo path.
-			if (eventArgs.Sender is Torvolio.CaltaRa.Model.BRoom && eventArgs.Description == Torvolio.CyCore.BaseObjectEventDescription.DocumentRemove)
+			if (eventArgs.Sender is Torvolio.CaltaRa.Model.BRoom && eventArgs.Description == Torvolio.CyCore.BaseObjectEventDescription.ObjectDocRemoved)
 			{
-				base.Document.Remove(this, Document.UndoMode.Undo);
+				base.Document.Remove(this, Document.UndoMode.CreateItem);
 				return;
 			}
 			// Only notifications whose sender is one of this element's openings are handled
@@ -203,23 +202,19 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				switch (eventArgs.Description)
 				{
-					case Torvolio.CyCore.BaseObjectEventDescription.PropsChanged:
-					case Torvolio.CyCore.BaseObjectEventDescription.MaterialChanged:
+					case Torvolio.CyCore.BaseObjectEventDescription.ObjectChanged:
+					case Torvolio.CyCore.BaseObjectEventDescription.MaterialUpdated:
 					case Torvolio.CyCore.BaseObjectEventDescription.GeometryChanged:
-					case Torvolio.CyCore.BaseObjectEventDescription.ClassificationChanged:
-					case Torvolio.CyCore.BaseObjectEventDescription.PropReferenceModify:
 						break;
 					// A removed or export-forced opening drops this element's view representation
 					// immediately.
-					case Torvolio.CyCore.BaseObjectEventDescription.DocumentRemove:
-					case Torvolio.CyCore.BaseObjectEventDescription.ExportForce:
+					case Torvolio.CyCore.BaseObjectEventDescription.ObjectDocRemoved:
+					case Torvolio.CyCore.BaseObjectEventDescription.ObjectUpdated:
 						base.Document.ViewManRemove(this, bImmed: true);
 						return;
-					case Torvolio.CyCore.BaseObjectEventDescription.DocumentAdd:
+					case Torvolio.CyCore.BaseObjectEventDescription.ObjectDocInserted:
 					case Torvolio.CyCore.BaseObjectEventDescription.Modified:
-					case Torvolio.CyCore.BaseObjectEventDescription.VisibilityChanged:
-					case Torvolio.CyCore.BaseObjectEventDescription.LayerChanged:
-					case Torvolio.CyCore.BaseObjectEventDescription.ReferenceAdded:
+					case Torvolio.CyCore.BaseObjectEventDescription.ASSOCIATED_CHANGED:
 						_ = eventArgs.Reactive;
 						return;
 				}
@@ -253,7 +248,7 @@ namespace Torvolio.CaltaRa.Elements
 
 		public override string GetTypeName(Torvolio.CyGUI.Base.TypeNameCase nameCase)
 		{
-			if (nameCase == Torvolio.CyGUI.Base.TypeNameCase.SingularUpperCase)
+			if (nameCase == Torvolio.CyGUI.Base.TypeNameCase.Singular)
 			{
 				return ResourceHelper.GetString("strInternalCladding");
 			}
@@ -268,9 +263,9 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			IList list = AddDialogPages(args);
 			// Custom handling lets OnAppliedData receive data, defaults and preview events itself.
-			args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
-			args.PageDialog.DefaultsEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
-			args.PageDialog.PreviewEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
+			args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
 			return list;
 		}
 

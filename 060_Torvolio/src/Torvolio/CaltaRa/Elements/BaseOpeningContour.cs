@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.Serialization;
-using Torvolio.CyCore.Events;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;

@@ -4,7 +4,6 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Visitor;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Events;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyMath;
@@ -176,7 +175,7 @@ namespace Torvolio.CaltaRa.Elements
                     // above are still drawn.
                     if (mesh == null || mesh.WorldBounds.Empty)
                         break;
-                var mobj = new V2DMeshObject(mesh, mesh.GetWorldPosition(), mT2D2Local, props.TopViewLineProps, V2DObjectBehaviorFlags.Behavior_Center_Screen_Pos | V2DObjectBehaviorFlags.Behavior_Scale, viewMan.RepresentationFlags);
+                var mobj = new V2DMeshObject(mesh, mesh.GetWorldPosition(), mT2D2Local, props.TopViewLineProps, V2DObjectBehaviorFlags.Fixed | V2DObjectBehaviorFlags.SmoothScaling, viewMan.RepresentationFlags);
                     viewMan.InsertV2DObject(this, mobj);
                     break;
                 
@@ -203,7 +202,7 @@ namespace Torvolio.CaltaRa.Elements
             {
                 (viewMan as ViewManSection).InsertMeshObject(this, GetVisualizationObject(), props.SectionLineProps, 
                     HatchFillProperties.Empty, 
-                    V2DObjectBehaviorFlags.Behavior_Center_Screen_Pos | V2DObjectBehaviorFlags.Behavior_Scale | V2DObjectBehaviorFlags.Behavior_Rotated_About_Screen_Z_Axis);
+                    V2DObjectBehaviorFlags.Fixed | V2DObjectBehaviorFlags.SmoothScaling | V2DObjectBehaviorFlags.Angulable);
                 
                 
             }

@@ -110,7 +110,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // Changes that touch only movable properties never alter the railing geometry, so no
             // rebuild is offered for them.
-            if (modification.AnyFlagsSet(Modifications.OnlyMoveableProps))
+            if (modification.AnyFlagsSet(Modifications.AssignProperties))
                 return false;
             return true;
         }
@@ -167,7 +167,7 @@ namespace Torvolio.CaltaRa.Elements
             baseSegment.SegmentLine.CopyValuesFrom(baseLine);
             if (props.UseSegmentObject3D)
             {
-                ISceneNode visu = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object3D].
+                ISceneNode visu = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].
                        DefaultPaths.GetAbsolutePath(props.ObjFile));
                 Vector3 ext = visu.GetWorldExtends();
                 
@@ -1178,7 +1178,7 @@ namespace Torvolio.CaltaRa.Elements
             }
 
             //Befestigung
-            if (solidFilling.FastenerLayout != FastenerType.NoFastener || solidFilling.FrameLayout == FrameType.Default)
+            if (solidFilling.FastenerLayout != FastenerType.None || solidFilling.FrameLayout == FrameType.Default)
             {
                 Line3 solidSegment = new Line3(fLine);
                 if (segment.LastInRow) solidSegment.Extend(0, segment.Pole.Width / 2);
@@ -1372,9 +1372,9 @@ namespace Torvolio.CaltaRa.Elements
                 {
                     visualizationObject.Selectable = true;
 
-                    string tmpAssetName = IOManager.IORegistry[CyFileType.Object3D].
+                    string tmpAssetName = IOManager.IORegistry[CyFileType.Object].
                        DefaultPaths.GetAbsolutePath(props.ObjFile);
-                    string tmpAssetFinalName = IOManager.IORegistry[CyFileType.Object3D].
+                    string tmpAssetFinalName = IOManager.IORegistry[CyFileType.Object].
                           DefaultPaths.GetAbsolutePath(props.FinalFile);
                     ISceneNode baseVisu = SceneManager.LoadSceneNode(tmpAssetName);
                     baseVisu.Selectable = true;
@@ -1762,9 +1762,9 @@ namespace Torvolio.CaltaRa.Elements
             BaseRailingProperties props = (BaseRailingProperties)RailingProps;
 
             viewMan.InsertPoly3(this, props.InputPoly, props.LineProps, HatchFillProperties.Empty,
-                    V2DObjectBehaviorFlags.SelectableByClick |
-                    V2DObjectBehaviorFlags.Scaleable |
-                    V2DObjectBehaviorFlags.Mutable);
+                    V2DObjectBehaviorFlags.Selectable |
+                    V2DObjectBehaviorFlags.Modifiable |
+                    V2DObjectBehaviorFlags.Modifiable);
 
             // The mesh outline is drawn only for 3D-object railings without a handrail. All others
             // show only the input line.
@@ -1772,9 +1772,9 @@ namespace Torvolio.CaltaRa.Elements
             {
                 V2DMeshObject mesh = new V2DMeshObject(GetVisualizationObject(),
                     visualizationObject.GetWorldPosition(), viewMan.Transform.Inverse(), props.LineProps,
-                    V2DObjectBehaviorFlags.SelectableByClick |
-                   V2DObjectBehaviorFlags.Scaleable |
-                   V2DObjectBehaviorFlags.Mutable,
+                    V2DObjectBehaviorFlags.Selectable |
+                   V2DObjectBehaviorFlags.Modifiable |
+                   V2DObjectBehaviorFlags.Modifiable,
                    viewMan.RepresentationFlags);
                 viewMan.InsertV2DObject(this, mesh);
             }
@@ -1881,8 +1881,8 @@ namespace Torvolio.CaltaRa.Elements
 
         public bool IsModifiableBy(ReshapeModifications modification)
         {
-            if (modification.AnyFlagsSet(ReshapeModifications.Movable |
-                                         ReshapeModifications.Moving))
+            if (modification.AnyFlagsSet(ReshapeModifications.Move |
+                                         ReshapeModifications.Move))
                 return true;
 
             return false;
@@ -1928,7 +1928,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             get
             {
-                return AllowedReshapeViews.Top;
+                return AllowedReshapeViews.TopView;
             }
         }
         public bool ResizeAtOnce

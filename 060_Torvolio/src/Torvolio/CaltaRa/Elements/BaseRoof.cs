@@ -5,6 +5,7 @@ using Torvolio.CyMath;
 using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
 using Torvolio.CaltaRa;
@@ -242,8 +243,8 @@ namespace Torvolio.CaltaRa.Elements
 			// Setting eventhandling
 			if (args.PageDialog != null)
 			{
-				args.PageDialog.DataEventHandling = PageEventHandlingType.InstantEvents;
-				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.InstantEvents;
+				args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
 				args.PageDialog.PreviewEventHandling = PageEventHandlingType.InstantEvents;
 			}
 			return pages;
@@ -875,7 +876,7 @@ namespace Torvolio.CaltaRa.Elements
             // otherwise the result is null.
             if (this.ComputeRoof() != false)
             {
-                RoofTreeBuilder builder = new RoofTreeBuilder(this);
+                ad.RoofTimberSection builder = new ad.RoofTimberSection(this);
                 NcTree tree = builder.CreateTree();
                 if (tree != null && tree.CreateSolids((NcNode)null) != null)
                 {

@@ -22,7 +22,6 @@ using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V3D;
 
 using Torvolio.CyCore.Tools.MultiCopy;
 
@@ -148,7 +147,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			get
 			{
-				Torvolio.PrilaZo.Unit unit = Torvolio.CyCore.Application.Settings.Unit.Units[(int)Torvolio.PrilaZo.UnitFormatInfo.FormatType.FT_LENGTH];
+				Torvolio.PrilaZo.Unit unit = Torvolio.CyCore.Application.Settings.Unit.Units[(int)Torvolio.PrilaZo.UnitType.Length];
 				if (unit != null)
 					return $"{base.ItemDescription} ({unit.FormatValue(Width, false)} x {unit.FormatValue(Height, false)})";
 				else
@@ -162,9 +161,9 @@ namespace Torvolio.CaltaRa.Elements
 			// Forbid the use of some mutation options
 			if (FlagSet.AnyFlagsSet(
 				modification,
-				Modifications.ARRAY_ELEMENTS_BY_STEP |
-				Modifications.ARRAY_ELEMENTS_BY_SPACE |
-				Modifications.ARRAY_ELEMENT_BY_NORMAL)
+				Modifications.Copy |
+				Modifications.Copy |
+				Modifications.Copy)
 			)
 				return false;
 			//
@@ -217,7 +216,7 @@ namespace Torvolio.CaltaRa.Elements
 					representationProps.LineProps /*lineProps*/,
 					V2DObjectBehaviorFlags.ReplaceableObject
 					| V2DObjectBehaviorFlags.SelectableObject
-					| V2DObjectBehaviorFlags.FillableObject /*objectBehavior*/);
+					| V2DObjectBehaviorFlags.VisisbleInFill /*objectBehavior*/);
 				poly.Transform(transformation.Matrix);
 				viewMan.InsertV2DObject(this, poly);
 			}
@@ -356,7 +355,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (Parent == eventArgs.Sender)
 			{
 				BaseObjectEventDescription eventDescription = eventArgs.Description;
-				if (eventDescription == BaseObjectEventDescription.ChildBorn)
+				if (eventDescription == BaseObjectEventDescription.ChildElementModified)
 				{
 					if (!eventArgs.Reactive)
 					{
@@ -752,7 +751,7 @@ namespace Torvolio.CaltaRa.Elements
 				new Poly2(topViewPoly, AxisType.Z) /*poly3*/,
 				representationProps.FillProps /*fillProps*/,
 				LineProperties.Empty /*lineProps*/,
-				V2DObjectBehaviorFlags.ReplaceableObject | V2DObjectBehaviorFlags.SelectableObject | V2DObjectBehaviorFlags.FillableObject /*objectBehavior*/);
+				V2DObjectBehaviorFlags.ReplaceableObject | V2DObjectBehaviorFlags.SelectableObject | V2DObjectBehaviorFlags.VisisbleInFill /*objectBehavior*/);
 			object2D.Transform(transformation.Matrix);
 			viewMan.InsertV2DObject(this, object2D);
 		}

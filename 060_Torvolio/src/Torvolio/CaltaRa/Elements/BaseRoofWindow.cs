@@ -161,13 +161,13 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.ValueModified:
+				case DialogChangeReason.NonVisualParamChanged:
 					this.UpdateRoofWindow(true, true, false);
 					break;
 
 				// DataModified skips the file reload and only rebuilds the solid; any other reason
 				// does nothing here.
-				case DialogChangeReason.DataModified:
+				case DialogChangeReason.VisualHelperChanged:
 					this.UpdateRoofWindow(false, true, false);
 					break;
 			}
@@ -219,7 +219,7 @@ namespace Torvolio.CaltaRa.Elements
 				// change here can rebuild the whole roof tree.
 				AECElement root = GetRoot();
 
-				this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Modified, GetTypeName(TypeNameCase.Singular));
+				this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.Singular));
 				this.objectDocument.DocUndoManager.AddElement(root);
 			}
 		}
@@ -315,7 +315,7 @@ namespace Torvolio.CaltaRa.Elements
 				return null;
 
 			IList objects = this.AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.ConstructAndTransform;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return objects;
 		}
@@ -410,7 +410,7 @@ namespace Torvolio.CaltaRa.Elements
 					new Poly2(topViewPoly, AxisType.Z),
 					HatchFillProperties.Empty, 
 					representationProps.TopViewLineProps, 
-					V2DObjectBehaviorFlags.Print | V2DObjectBehaviorFlags.DetectCurve | V2DObjectBehaviorFlags.SelectVisually);
+					V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.ComputeClosestPoint | V2DObjectBehaviorFlags.Selectable);
 
 				v2dPoly.Transform(this.transformation.Matrix);
 				viewMan.InsertV2DObject(this, v2dPoly);
@@ -418,7 +418,7 @@ namespace Torvolio.CaltaRa.Elements
 			else if (viewMan is ViewManSection)
 			{
 				((ViewManSection)viewMan).InsertMeshObject(this, GetVisualizationObject(), representationProps.SectionLineProps,
-					HatchFillProperties.Empty, V2DObjectBehaviorFlags.SelectVisually | V2DObjectBehaviorFlags.DetectCurve);
+					HatchFillProperties.Empty, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.ComputeClosestPoint);
 			}
 		}
 
@@ -435,7 +435,7 @@ namespace Torvolio.CaltaRa.Elements
 
 			Poly2 poly = contour.GetPolygon();
 			// Winding is set to Invalid, a value the polygon is left with.
-			poly.Winding = WindingRule.Invalid;
+			poly.Winding = WindingRule.None;
 
 			if (!NearUtil.NearZero(refNormalRotation))
 				poly.Rotate(refNormalRotation);

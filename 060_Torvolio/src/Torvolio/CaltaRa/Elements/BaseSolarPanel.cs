@@ -194,10 +194,10 @@ namespace Torvolio.CaltaRa.Elements
                 // A change of property set switches sizes and offsets but not the file, so only
                 // the solid is rebuilt; a parameter change may name a new file and therefore
                 // reloads it.
-                case DialogChangeReason.PropSetType:
+                case DialogChangeReason.NonVisualParamChanged:
                     UpdateSolarPanel(false, true, false);
                     break;
-                case DialogChangeReason.ParameterChanged:
+                case DialogChangeReason.VisualHelperChanged:
                     UpdateSolarPanel(true, true, false);
                     break;
             }
@@ -293,7 +293,7 @@ namespace Torvolio.CaltaRa.Elements
                 AECElement root = GetRoot();
 
                 // open the undo entry and add the element. Undo manager relies only on the root eh element.
-                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.ModifyObject, GetTypeName(TypeNameCase.Normal));
+                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.Singular));
                 objectDocument.DocUndoManager.AddElement(root);
             }
         }
@@ -412,7 +412,7 @@ namespace Torvolio.CaltaRa.Elements
         public override string GetTypeName(TypeNameCase nameCase)
         {
             switch (nameCase) {
-                case TypeNameCase.Normal:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strSolarPanelSingular");
 
                 case TypeNameCase.Plural:
@@ -441,7 +441,7 @@ namespace Torvolio.CaltaRa.Elements
             IList editElements = AddDialogPages(args);
             // Preview events are switched off while the dialog is open, so edits are applied only
             // through OnAppliedData.
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.Off;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
             return editElements;
         }

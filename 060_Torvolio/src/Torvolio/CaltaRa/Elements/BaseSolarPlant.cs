@@ -8,7 +8,6 @@ using System.Reflection;
 using System.Runtime.Serialization;
 using System.Text;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.UndoRedo;
@@ -29,7 +28,6 @@ using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
-using Torvolio.CyGUI.Dialogs;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
@@ -130,10 +128,10 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.ValueChanged:
+				case DialogChangeReason.NonVisualParamChanged:
 					UpdateSolarPlant(true, true, true, false);
 					break;
-				case DialogChangeReason.ImageChanged:
+				case DialogChangeReason.VisualParamChanged:
 					UpdateSolarPlant(false, false, true, false);
 					break;
 			}
@@ -416,7 +414,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (objectDocument != null && objectDocument.DocUndoManager != null)
 			{
 				AECElement root = GetRoot();
-				objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, GetTypeName(TypeNameCase.CaseSensitiveSingular));
+				objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.Singular));
 				objectDocument.DocUndoManager.AddElement(root);
 			}
 		}
@@ -467,9 +465,9 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.CaseSensitivePlural:
+				case TypeNameCase.Plural:
 					return ResourceHelper.GetString("strSolarPlantPlural");
-				case TypeNameCase.CaseSensitiveGenetive:
+				case TypeNameCase.Genitive:
 					return ResourceHelper.GetString("strSolarPlantGenitive");
 			}
 			return ResourceHelper.GetString("strSolarPlantSingular");
@@ -479,7 +477,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			if (args == null) return null;
 			IList pageList = AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.IgnoreEvents;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 			return pageList;
 		}
 

@@ -10,7 +10,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.IO;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
@@ -195,7 +194,7 @@ namespace Torvolio.CaltaRa.Elements
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.SelectionChanged:   // Tree selection has been changed.
+                case DialogChangeReason.NonVisualParamChanged:   // Tree selection has been changed.
                     solidProps.SelectedNode = eventArgs.EventArgs.Data as CsgTreeNode;
                     if (this.visualizationObject == null)
                         this.visualizationObject = this.GetVisualizationObject();
@@ -205,12 +204,10 @@ namespace Torvolio.CaltaRa.Elements
                     if (solidProps.SelectedNode != null)
                         this.ShowTreeNodeSolidInfo(solidProps.SelectedNode);
                     break;
-                case DialogChangeReason.Color:              // Color has been changed.
-                case DialogChangeReason.Transparency:       // Transparency has been changed.
-                case DialogChangeReason.ShowMaterial:       // Show material has been changed.
+                case DialogChangeReason.VisualParamChanged:              // Color has been changed.
                     this.UpdateVisualizationObject();
                     break;
-                case DialogChangeReason.Material:           // Material has been changed.
+                case DialogChangeReason.MaterialChanged:           // Material has been changed.
                     // A material change renumbers the visual material indices, so the whole
                     // geometry and 3D node must be recreated rather than just updated.
                     this.visualizationMaterials.Clear();
@@ -232,8 +229,8 @@ namespace Torvolio.CaltaRa.Elements
         {
             base.UpdateModified(eventArgs);
 
-            if (eventArgs.Description == BaseObjectEventDescription.DroppedOnCanvas
-                || eventArgs.Description == BaseObjectEventDescription.DroppedOnSceneAll)
+            if (eventArgs.Description == BaseObjectEventDescription.ObjectMaterialDropped
+                || eventArgs.Description == BaseObjectEventDescription.ObjectMaterialDropped)
             {
                 BaseObjectEventDroppedMaterial droppedNode = eventArgs.Data as BaseObjectEventDroppedMaterial;
                 if (droppedNode != null)
@@ -275,7 +272,7 @@ namespace Torvolio.CaltaRa.Elements
                         if (solidFace.Plane.Normal.z > 0 && !Util.NearZero(solidFace.Plane.Normal.z))
                         {
                             viewMan.InsertPoly3Ex(this, solidFace.Poly, lineProps, fillProps,
-                                 V2DObjectBehaviorFlags.MoveAble | V2DObjectBehaviorFlags.ReshapeAble | V2DObjectBehaviorFlags.KeepNameVisible);
+                                 V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.ReshapeHandlesVisible | V2DObjectBehaviorFlags.Visible);
                         }
                     }
                 }
@@ -445,7 +442,7 @@ namespace Torvolio.CaltaRa.Elements
             IList pageList = this.AddDialogPages(args);
             // Preview events are switched off, so dialog edits reach the element only through
             // OnAppliedData.
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
             return pageList;
         }
 
@@ -747,9 +744,9 @@ namespace Torvolio.CaltaRa.Elements
             BaseSolidSubtraction sub = new BaseSolidSubtraction(doc, this);
             // Removal and insertion both skip undo, so this conversion cannot be undone. The
             // transformation is copied after insertion.
-            this.objectDocument.Remove(this, Document.UndoMode.NoUndo);
+            this.objectDocument.Remove(this, Document.UndoMode.None);
             sub.ConstructSolidGeometry();
-            this.objectDocument.Insert(sub, foil, Document.UndoMode.NoUndo);
+            this.objectDocument.Insert(sub, foil, Document.UndoMode.None);
             sub.Transformation.CopyValuesFrom(this.transformation);
 
         }
@@ -950,7 +947,7 @@ namespace Torvolio.CaltaRa.Elements
             // Orten.
             if (props.SolidTree.Root is CsgNodeExtrusion || props.SolidTree.Root is CsgNodeRotation || props.SolidTree.Root is CsgNodeSweep)
                 return true;
-            if ((modification & ReshapeModifications.Orten) == ReshapeModifications.Orten)
+            if ((modification & ReshapeModifications.Move) == ReshapeModifications.Move)
                 return true;
             return false;
         }

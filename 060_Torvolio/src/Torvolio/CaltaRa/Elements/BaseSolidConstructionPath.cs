@@ -217,9 +217,9 @@ namespace Torvolio.CaltaRa.Elements
       {
          switch (modification)
          {
-            case Modifications.Scaling:
-            case Modifications.Changing:
-            case Modifications.MaterialReplace:
+            case Modifications.Scale:
+            case Modifications.Transform:
+            case Modifications.AssignProperties:
                return false;
          }
 

@@ -113,12 +113,10 @@ namespace Torvolio.CaltaRa.Elements {
 				return;
 			}
 			switch (eventArgs.EventArgs.Reason) {
-			case DialogChangeReason.Material:
-			case DialogChangeReason.MaterialAssignment:
-			case DialogChangeReason.ReplaceMaterial:
+			case DialogChangeReason.MaterialChanged:
 				UpdateVisualizationObject();
 				break;
-			case DialogChangeReason.Properties:
+			case DialogChangeReason.NonVisualParamChanged:
 				visualizationMaterials.Clear();
 				solidProps.Materials.ResetVisuMaterialIndices();
 				solidProps.Materials.UpdateVisuMaterials(visualizationMaterials);
@@ -130,7 +128,7 @@ namespace Torvolio.CaltaRa.Elements {
 				break;
 			// Only the selection in the tree changed, so geometry is kept and just the helper box
 			// lines are cleared and redrawn for the new selection.
-			case DialogChangeReason.SolidTree:
+			case DialogChangeReason.VisualParamChanged:
 				solidProps.SelectedNode = eventArgs.EventArgs.Data as CsgTreeNode;
 				if (visualizationObject == null) {
 					visualizationObject = GetVisualizationObject();
@@ -147,7 +145,7 @@ namespace Torvolio.CaltaRa.Elements {
 
 		public override void UpdateModified(BaseObjectEventArgs eventArgs) {
 			base.UpdateModified(eventArgs);
-			if ((eventArgs.Description == BaseObjectEventDescription.Remove) || (eventArgs.Description == BaseObjectEventDescription.Delete)) {
+			if ((eventArgs.Description == BaseObjectEventDescription.ObjectDocRemoved) || (eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)) {
 				BaseObjectEventDroppedMaterial droppedMaterial = eventArgs.Data as BaseObjectEventDroppedMaterial;
 				if (droppedMaterial != null) {
 					// Frees the preview image cached in the Tag of the dropped material's visual
@@ -161,23 +159,23 @@ namespace Torvolio.CaltaRa.Elements {
 						}
 					}
 				}
-			} else if ((eventArgs.Description == BaseObjectEventDescription.ElementMove) || (eventArgs.Description == BaseObjectEventDescription.ElementCopy)) {
+			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMoved) || (eventArgs.Description == BaseObjectEventDescription.Created)) {
 				SolidSubtractionProperties subtractionProps = SolidProps;
 				if (subtractionProps != null) {
 					subtractionProps.OnParentUpdatedEventHandler(eventArgs);
 				}
 				UpdateDetectionArgs();
-			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMove) || (eventArgs.Description == BaseObjectEventDescription.ObjectCopy)) {
+			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMoved) || (eventArgs.Description == BaseObjectEventDescription.Created)) {
 				SolidSubtractionProperties subtractionProps = SolidProps;
 				if (subtractionProps != null) {
 					subtractionProps.OnChildChangedEventHandler(eventArgs);
 				}
-			} else if ((eventArgs.Description == BaseObjectEventDescription.ModifyElementMove) || (eventArgs.Description == BaseObjectEventDescription.ModifyElementScale) || (eventArgs.Description == BaseObjectEventDescription.ElementPlace) || (eventArgs.Description == BaseObjectEventDescription.ElementRotate) || (eventArgs.Description == BaseObjectEventDescription.ElementReferenceChanged) || (eventArgs.Description == BaseObjectEventDescription.ElementTransform) || (eventArgs.Description == BaseObjectEventDescription.ElementTransformed)) {
+			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMoved) || (eventArgs.Description == BaseObjectEventDescription.ObjectResized) || (eventArgs.Description == BaseObjectEventDescription.ObjectDocInserted) || (eventArgs.Description == BaseObjectEventDescription.ObjectRotated) || (eventArgs.Description == BaseObjectEventDescription.ASSOCIATED_CHANGED) || (eventArgs.Description == BaseObjectEventDescription.ObjectTransformed) || (eventArgs.Description == BaseObjectEventDescription.ObjectTransformed)) {
 				UpdateDetectionArgs();
 				// A shell foil needs the element re-registered with the manager after placement or
 				// transform changes; interactive moves and scales are excluded, presumably to
 				// avoid re-registering on every drag step.
-				if ((this.Foil is BFoilShell) && (eventArgs.Description != BaseObjectEventDescription.ModifyElementMove) && (eventArgs.Description != BaseObjectEventDescription.ModifyElementScale)) {
+				if ((this.Foil is BFoilShell) && (eventArgs.Description != BaseObjectEventDescription.ObjectMoved) && (eventArgs.Description != BaseObjectEventDescription.ObjectResized)) {
 					AECManager.ChangeElement(this, true, true, false);
 				}
 			}
@@ -338,7 +336,7 @@ namespace Torvolio.CaltaRa.Elements {
 			Vector3 origin;
 			// For resize and vertical moves the handle is the plane's reference point in world
 			// space, or otherwise the bottom center of the solid bounds.
-			if (FlagSet.AnyFlagsSet(modification, Modifications.MoveToolResize | Modifications.MoveToolVertical)) {
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Resize | Modifications.MoveZ)) {
 				Plane subtractionPlane = GetSubtractionPlane();
 				if (subtractionPlane != null) {
 					origin = subtractionPlane.GetPointInPlane();
@@ -355,7 +353,7 @@ namespace Torvolio.CaltaRa.Elements {
 		}
 
 		public override ToolConstraint GetMutationConstraint(Tool tool, Modifications modification) {
-			if (FlagSet.AnyFlagsSet(modification, Modifications.MoveToolResize | Modifications.MoveToolVertical)) {
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Resize | Modifications.MoveZ)) {
 				Plane subtractionPlane = GetSubtractionPlane();
 				if (subtractionPlane == null) {
 					return base.GetMutationConstraint(tool, modification);
@@ -401,7 +399,7 @@ namespace Torvolio.CaltaRa.Elements {
 				return null;
 			}
 			IList pagelinks = this.AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.NotifyAll;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.AllPages;
 			return pagelinks;
 		}
 
@@ -694,7 +692,7 @@ namespace Torvolio.CaltaRa.Elements {
 
 		public AllowedReshapeViews AllowedViews {
 			get {
-				return AllowedReshapeViews.PlanView;
+				return AllowedReshapeViews.TopView;
 			}
 			set {
 			}
@@ -744,7 +742,7 @@ namespace Torvolio.CaltaRa.Elements {
 
 		public BoundsIntersectionType CheckBounds(IBounds targetBounds) {
 			if (targetBounds == null || targetBounds.Empty) {
-				return BoundsIntersectionType.NotIntersect;
+				return BoundsIntersectionType.None;
 			}
 			Plane subtractionPlane = GetSubtractionPlane();
 			if (subtractionPlane != null) {
@@ -753,23 +751,23 @@ namespace Torvolio.CaltaRa.Elements {
 				// A cut plane is tested by which side holds the bounds rather than by the solid,
 				// since the plane has no finite volume.
 				if (subtractionPlane.EnclosesBounds(existSolidMin, existSolidMax)) {
-					return BoundsIntersectionType.Enclose;
+					return BoundsIntersectionType.Enclosure;
 				} else if (subtractionPlane.IntersectsBounds(existSolidMin, existSolidMax)) {
-					return BoundsIntersectionType.Intersect;
+					return BoundsIntersectionType.Intersection;
 				} else {
-					return BoundsIntersectionType.NotIntersect;
+					return BoundsIntersectionType.None;
 				}
 			}
 			IBounds ownSolidBounds = solids.GetBounds();
 			if (ownSolidBounds == null || ownSolidBounds.Empty) {
-				return BoundsIntersectionType.NotIntersect;
+				return BoundsIntersectionType.None;
 			}
 			if (ownSolidBounds.EnclosesBounds(targetBounds)) {
-				return BoundsIntersectionType.Enclose;
+				return BoundsIntersectionType.Enclosure;
 			} else if (ownSolidBounds.IntersectsBounds(targetBounds)) {
-				return BoundsIntersectionType.Intersect;
+				return BoundsIntersectionType.Intersection;
 			}
-			return BoundsIntersectionType.NotIntersect;
+			return BoundsIntersectionType.None;
 		}
 
 		public Solid GetSubtractionSolid() {

@@ -103,8 +103,8 @@ namespace Torvolio.CaltaRa.Elements
         public override bool IsMutableBy(Modifications modification)
         {
             // Any scaling is refused, because the geometry is built from the property values.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.ScaleX | Modifications.ScaleY | 
-                                    Modifications.ScaleZ))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Scale | Modifications.Scale | 
+                                    Modifications.Scale))
             {
                 return false;
             }
@@ -147,11 +147,11 @@ namespace Torvolio.CaltaRa.Elements
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.PreviewBtn:
+                case DialogChangeReason.VisualParamChanged:
                     this.UpdateVisualizationObject();
                     return;
 
-                case DialogChangeReason.DataBtn:
+                case DialogChangeReason.NonVisualParamChanged:
                     this.ConstructSolidGeometry();
                     this.visualizationObject = 
                         this.CreateVisualizationObject();
@@ -179,7 +179,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // A mirrored stair turns the other way, so Left and Right swap. NONE and any other
             // mode stay unchanged.
-            if (this.Props.InputMode != eStairSide.NONE)
+            if (this.Props.InputMode != eStairSide.Center)
             {
                 if (this.Props.InputMode == eStairSide.Left)
                 {
@@ -195,7 +195,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public override void Mirror(Plane plane, bool createUndoEntry)
         {
-            if (this.Props.InputMode != eStairSide.NONE)
+            if (this.Props.InputMode != eStairSide.Center)
             {
                 if (this.Props.InputMode == eStairSide.Left)
                 {
@@ -360,8 +360,8 @@ namespace Torvolio.CaltaRa.Elements
                             if (polygon.GetPolygonPlane().Normal.z > 0.0001)
                             {
                                 viewMan.InsertPoly3Ex(this, polygon, drawProps, hatch, 
-                                               V2DObjectBehaviorFlags.SelectableLine | 
-                                               V2DObjectBehaviorFlags.SelectableSurface);
+                                               V2DObjectBehaviorFlags.Selectable | 
+                                               V2DObjectBehaviorFlags.SelectByHatch);
                             }
                         }
                     }
@@ -432,7 +432,7 @@ namespace Torvolio.CaltaRa.Elements
                     return ResourceHelper.GetString("strStair");
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strStairs");
-                case TypeNameCase.NoCase:
+                case TypeNameCase.Unnamed:
                     return ResourceHelper.GetString("strStair");
                 default:
                     return ResourceHelper.GetString("strStair");
@@ -444,11 +444,11 @@ namespace Torvolio.CaltaRa.Elements
             args.PageDialog.Text = ResourceHelper.GetString("strStair");
             IList result = this.AddDialogPages(args);
             args.PageDialog.DataEventHandling = 
-                PageEventHandlingType.NotHandledByAplication;
+                PageEventHandlingType.FirstPageDataObject;
             args.PageDialog.DefaultsEventHandling = 
-                PageEventHandlingType.NotHandledByAplication;
+                PageEventHandlingType.FirstPageDataObject;
             args.PageDialog.PreviewEventHandling = 
-                PageEventHandlingType.NotHandledByAplication;
+                PageEventHandlingType.FirstPageDataObject;
             return result;
         }
 
@@ -496,7 +496,7 @@ namespace Torvolio.CaltaRa.Elements
                         }
                         break;
 
-                    case BaseObjectEventDescription.Inserting:
+                    case BaseObjectEventDescription.ObjectDocInserted:
                     case BaseObjectEventDescription.Inserted:
                         // A reactive insert pushes the hole through to the floor above. Otherwise
                         // the flag is cleared and the stair is rebuilt without an opening.
@@ -528,7 +528,7 @@ namespace Torvolio.CaltaRa.Elements
                 case BaseObjectEventDescription.Deleted:
                     if (this._aperture != null)
                     {
-                        Document.Remove(this._aperture, Document.UndoMode.NONE);
+                        Document.Remove(this._aperture, Document.UndoMode.None);
                     }
                     break;
                 case BaseObjectEventDescription.Added:
@@ -539,7 +539,7 @@ namespace Torvolio.CaltaRa.Elements
                         if (baseStair != null && baseStair.Props.StairAperture)
                         {
                             Document.Remove(baseStair.Aperture, 
-                                            Document.UndoMode.NONE, 
+                                            Document.UndoMode.None, 
                                             true, true);
                         }
                     }
@@ -832,9 +832,9 @@ namespace Torvolio.CaltaRa.Elements
             // have their text bottom-aligned.
             if (angle > 0.0 || Util.NearEqual(angle, 0.0))
             {
-                return VAlignment.VACenter;
+                return VAlignment.Center;
             }
-            return VAlignment.VABottom;
+            return VAlignment.Bottom;
         }
 
         public IGeo3D GetSnapGeo(ViewMan viewMan = null)
@@ -928,7 +928,7 @@ namespace Torvolio.CaltaRa.Elements
             {
                 if (this._aperture != null)
                 {
-                    this.Document.Remove(this._aperture, Document.UndoMode.NONE, false, true);
+                    this.Document.Remove(this._aperture, Document.UndoMode.None, false, true);
                     this.DeleteAperture();
                 }
                 return;
@@ -992,7 +992,7 @@ namespace Torvolio.CaltaRa.Elements
             // whatever is held is disposed and a fresh hole is built.
             if (this._aperture?.Foil != null)
             {
-                this.Document.Remove(this._aperture, Document.UndoMode.NONE, false, false);
+                this.Document.Remove(this._aperture, Document.UndoMode.None, false, false);
             }
             else if (this._aperture == null)
             {

@@ -112,11 +112,11 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.SingularForm:
+				case TypeNameCase.Singular:
 					return Resources.Strings.strStripFoundationSingular;
-				case TypeNameCase.PluralForm:
+				case TypeNameCase.Plural:
 					return Resources.Strings.strStripFoundationPlural;
-				case TypeNameCase.GenitiveForm:
+				case TypeNameCase.Genitive:
 					return Resources.Strings.strStripFoundationGenetive;
 				default:
 					return base.GetTypeName(nameCase);
@@ -134,9 +134,9 @@ namespace Torvolio.CaltaRa.Elements
 
 			// Applying the dialog creates new data objects, while defaults reuse the existing ones
 			// and no preview is given.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.CreateNew;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.UseExisting;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return result;
 		}

@@ -175,7 +175,7 @@ namespace Torvolio.CaltaRa.Elements {
         /// <returns></returns>
         public override bool IsMutableBy(Modifications modification) {
             // Replace and ChangeCursor are refused; every other modification is allowed.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Replace | Modifications.ChangeCursor)) {
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Copy | Modifications.ChangeDrawingPriority)) {
                 return false;
             }
             return true;
@@ -225,14 +225,13 @@ namespace Torvolio.CaltaRa.Elements {
 
             switch (eventArgs.EventArgs.Reason) {
                 // If the style changed, just update it and return. The geometry has to remain the same
-                case DialogChangeReason.Style: 
-                case DialogChangeReason.Pen:
-                case DialogChangeReason.Material: {
+                case DialogChangeReason.VisualParamChanged: 
+                case DialogChangeReason.MaterialChanged: {
                         UpdateVisualizationObject();
                         break;
                     }
                 // If the data changed, the geometry and the visualization object are rebuilt
-                case DialogChangeReason.Data: {
+                case DialogChangeReason.NonVisualParamChanged: {
                         ConstructSolidGeometry();
                         visualizationObject = CreateVisualizationObject();
                         break;
@@ -254,7 +253,7 @@ namespace Torvolio.CaltaRa.Elements {
             if (viewMan is ViewManTopView) {
                 // This marks the insertion point in plan.
                 viewMan.InsertPoint(this, p, MarkerProperties.Default,
-                    V2DObjectBehaviorFlags.DrawPoint);
+                    V2DObjectBehaviorFlags.Displayable);
 
                 // Draw ellipse with reference points in the plan view
                 if (SupportProps.SupportType == SupportType.Elliptical) {
@@ -262,7 +261,7 @@ namespace Torvolio.CaltaRa.Elements {
                     // are drawn as well to give visible grips.
                     foreach (Vector3 pt in anchorPoints) {
                         viewMan.InsertPoint(this, pt, MarkerProperties.Default,
-                                                    V2DObjectBehaviorFlags.DrawPoint);
+                                                    V2DObjectBehaviorFlags.Displayable);
                     }
                 }
                 LineProperties lp = SupportProps.LineProps;
@@ -277,7 +276,7 @@ namespace Torvolio.CaltaRa.Elements {
                 // Section view
                 if (viewMan is ViewManSection) {
                     // This is a vertical reference line from the insertion point up to z = Height.
-                    viewMan.InsertLineSegment(this, p, new Vector3(p.x, p.y, SupportProps.Height), LineProperties.Default, V2DObjectBehaviorFlags.Standard);
+                    viewMan.InsertLineSegment(this, p, new Vector3(p.x, p.y, SupportProps.Height), LineProperties.Default, V2DObjectBehaviorFlags.Default);
                     InsertSolid2DRep(viewMan, SupportProps.LineProps, HatchFillProperties.Empty);
                 }
             }
@@ -367,7 +366,7 @@ namespace Torvolio.CaltaRa.Elements {
             IList erg = this.AddDialogPages(args);
 
             // Needed for wall intersection works! Leave it!
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FullNotify;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
             return erg;
         }
 
@@ -522,7 +521,7 @@ namespace Torvolio.CaltaRa.Elements {
         /// <returns></returns>
         public bool IsModifiableBy(ReshapeModifications modification) {
             // Formula editing and moving through reshape are refused; everything else is allowed.
-            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.EditFormula | ReshapeModifications.Move)) {
+            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.Resize | ReshapeModifications.Move)) {
                 return false;
             }
             return true;
@@ -579,7 +578,7 @@ namespace Torvolio.CaltaRa.Elements {
 
             get {
                 // The setter ignores its value, so reshaping is always limited to non-face views.
-                return AllowedReshapeViews.NonFaceView;
+                return AllowedReshapeViews.TopView;
             }
 
             // ReSharper disable ValueParameterNotUsed

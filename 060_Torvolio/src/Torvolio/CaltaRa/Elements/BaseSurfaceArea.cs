@@ -5,7 +5,6 @@ namespace Torvolio.CaltaRa.Elements
     using Torvolio.CaltaRa.Model;
     using Torvolio.CyCore;
     using Torvolio.CyCore.Collections;
-    using Torvolio.CyCore.Events;
     using Torvolio.CyCore.Hatchures;
     using Torvolio.CyCore.Tools;
     using Torvolio.CyCore.V2D;
@@ -295,12 +294,12 @@ namespace Torvolio.CaltaRa.Elements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.AppearanceChanged:
+                    case DialogChangeReason.VisualParamChanged:
                         this.ConstructSolidGeometry();
                         this.visualizationObject = this.CreateVisualizationObject();
                         break;
 
-                    case DialogChangeReason.ValueChanged:
+                    case DialogChangeReason.NonVisualParamChanged:
                         this.UpdateVisualizationObject();
                         break;
                 }
@@ -394,7 +393,7 @@ namespace Torvolio.CaltaRa.Elements
             }
             args.PageDialog.Text = ResourceHelper.GetString("strBaseSurfaceTitle");
             IList list = this.AddDialogPages(args);
-            args.PageDialog.DataEventHandling = PageEventHandlingType.UpdateEveryValueChange | PageEventHandlingType.ApplyOnForceCloseWindow;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages | PageEventHandlingType.AllPages;
             return list;
         }
 
@@ -961,7 +960,7 @@ namespace Torvolio.CaltaRa.Elements
                     {
                         operation2.Points.Add(new Vector2(Util.Round(vector2.x, 5), Util.Round(vector2.y, 5)));
                     }
-                    Poly2List list = Poly2Clipper.Clip(Poly2Clipper.OperationType.OperationIntersection, operation2, other);
+                    Poly2List list = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, operation2, other);
                     if (list.Count > 1)
                     {
                         for (int k = 0; k < list.Count; k++)
@@ -979,7 +978,7 @@ namespace Torvolio.CaltaRa.Elements
                         for (int i = 0; i < list.Count; i++)
                         {
                             Poly2 other2 = list[i];
-                            list = Poly2Clipper.Clip(Poly2Clipper.OperationType.OperationIntersection, other2, list[0]);
+                            list = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, other2, list[0]);
                         }
                     }
                     // list[0] is read without a check, so the clip must return at least one
@@ -1086,7 +1085,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             get
             {
-                return AllowedReshapeViews.Plane | AllowedReshapeViews.Space;
+                return AllowedReshapeViews.Plane | AllowedReshapeViews.Plane;
             }
             set
             {

@@ -108,7 +108,7 @@ namespace Torvolio.CaltaRa.Elements
                 leftApex.AddToPoint(arrowLength * 2d / 3d, buttonDirection);
                 leftButton.Points.Add(leftApex);
                 leftButton.Closed = true;
-                V2DObjectBehaviorFlags activeFlags = V2DObjectBehaviorFlags.Overlay | V2DObjectBehaviorFlags.Highlighted | V2DObjectBehaviorFlags.Selectable;
+                V2DObjectBehaviorFlags activeFlags = V2DObjectBehaviorFlags.Overlay | V2DObjectBehaviorFlags.HighlightableByDrawingLayer | V2DObjectBehaviorFlags.Selectable;
                 V2DObjectBehaviorFlags inactiveFlags = V2DObjectBehaviorFlags.Overlay | V2DObjectBehaviorFlags.NotPrintable;
                 // The button matching the active side (bpb 0 = left, 1 = right) is drawn green,
                 // highlighted and selectable only in side-measure mode; all others stay red and

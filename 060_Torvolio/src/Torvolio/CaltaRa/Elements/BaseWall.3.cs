@@ -13,15 +13,12 @@ namespace Torvolio.CaltaRa.Elements
 	using Torvolio.CyMath.Collections;
 	using Torvolio.CyMath.Geo2D;
 	using Torvolio.CyMath.Geo3D;
-	using Torvolio.CyVisu.Base;
 	using Torvolio.CySolid;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyCore;
-	using Torvolio.CyCore.Attributes;
 	using Torvolio.CyCore.Editing.AssignProperties;
 	using Torvolio.CyCore.Tools;
 	using Torvolio.CyCore.Quantities;
-	using Torvolio.CyCore.Visitors;
 	using Torvolio.CaltaRa;
 	using Torvolio.CaltaRa.Elements.Wall;
 	using Torvolio.CaltaRa.Collections;
@@ -229,8 +226,8 @@ namespace Torvolio.CaltaRa.Elements
 			Torvolio.CyMath.Geo2D.Line2.IntersectLineResult ilr = line1.IntersectLine(thisWallLine, isp);
 			// A parallel result is always rejected. A hit beyond the segment ends is accepted only
 			// when bothSegments is false.
-			if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection) ||
-				((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Parallel) && !bothSegments))
+			if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed) ||
+				((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Failed) && !bothSegments))
 				result[0] = new Line2(collinear_pt, isp);
 
 			if(b_both_ends) {
@@ -238,8 +235,8 @@ namespace Torvolio.CaltaRa.Elements
 					wallLine.p2.AddedToPoint(1.0, wallLine.GetDirection().Perpendiculared()));
 				line2.Extend(1000, 1000);
 				ilr = line2.IntersectLine(thisWallLine, isp);
-				if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection) ||
-					((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Parallel) && !bothSegments))
+				if((ilr == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed) ||
+					((ilr != Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Failed) && !bothSegments))
 					result[1] = new Line2(wallLine.p2, isp);
 				//if there is a second point, the ends have to be changed so that the line starts at p2
 				if(result[1] != null)
@@ -297,11 +294,11 @@ namespace Torvolio.CaltaRa.Elements
 							// find the first intersection for both candidate walls
 							Torvolio.CyMath.Vector2 intSec = new Torvolio.CyMath.Vector2();
 							lineResult = candWallLine.IntersectLineOnBothSegments(line, intSec);
-							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection)
+							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed)
 								dd = line.p1.GetDistanceTo(intSec);
 							Torvolio.CyMath.Vector2 intSec_B = new Torvolio.CyMath.Vector2();
 							lineResult = candWallLine_B.IntersectLineOnBothSegments(line, intSec_B);
-							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Intersection)
+							if(lineResult == Torvolio.CyMath.Geo2D.Line2.IntersectLineResult.Completed)
 							{
 								_d = line.p1.GetDistanceTo(intSec_B);
 								if(_d < dd)

@@ -192,7 +192,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				// Description changed is to be ignored - due to the fact that moving an element causes it to be fired twice 
 				// first due to the actual move and second due to the coordinate system change in plan view we ignore it!
-				if(eventArgs.Description == CyCore.BaseObjectEventDescription.CSChanged)
+				if(eventArgs.Description == CyCore.BaseObjectEventDescription.ObjectTransformed)
 					return;
 
 
@@ -201,8 +201,8 @@ namespace Torvolio.CaltaRa.Elements
 					case CyCore.BaseObjectEventDescription.Changed:
 					case CyCore.BaseObjectEventDescription.Added:
 					case CyCore.BaseObjectEventDescription.Removed:
-					case CyCore.BaseObjectEventDescription.ParentChanged:
-					case CyCore.BaseObjectEventDescription.ChildChanged:
+					case CyCore.BaseObjectEventDescription.ASSOCIATED_CHANGED:
+					case CyCore.BaseObjectEventDescription.ChildElementModified:
 // Reactive notifications are ignored so that the Changed event fired below does not start another
 // rebuild.
 if (!eventArgs.Reactive)
@@ -221,11 +221,10 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 				}
 				switch(eventArgs.Description)
 				{
-					case CyCore.BaseObjectEventDescription.Msg_AlignWall:
-					case CyCore.BaseObjectEventDescription.Msg_AlignCutOut:
+					case CyCore.BaseObjectEventDescription.ObjectChanged:
 						FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 						break;
-					case CyCore.BaseObjectEventDescription.Transferred:
+					case CyCore.BaseObjectEventDescription.ObjectUpdated:
 						if(!eventArgs.Reactive)
 						{
 							// The transferred child makes bpl false before the element is changed.
@@ -245,7 +244,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			base.OnDocumentUndoRedo (sender, undoRedoData);
 
 			if(undoRedoData==null || undoRedoData.UndoRedoEntry==null ||
-				undoRedoData.UndoRedoEntry.TheType!= CyCore.UndoRedo.UndoManager.UndoType.Delete)
+				undoRedoData.UndoRedoEntry.TheType!= CyCore.UndoRedo.UndoManager.UndoType.Deleted)
 				return;
 
 			// There is nothing to remap when neither reference is set.
@@ -395,14 +394,14 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			if (seg.MatID < props.Materials.Count)
 			{
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p2, seg.p1, seg.p2);
-			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
+			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
 			  {
 				colorIDHit1 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;
 			  }
 
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p3, seg.p1, seg.p2);
-			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
+			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
 			  {
 				colorIDHit2 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;
@@ -417,14 +416,14 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			if (seg.MatID < props.Materials.Count)
 			{
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p2, seg.p1, seg.p2);
-			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
+			  if (res.Hit  && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
 			  {
 				colorIDHit1 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;
 			  }
 
 			  res = CyMath.Geo2D.Intersection2.IntersectionTwoLines(p1, p3, seg.p1, seg.p2);
-			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.AsSegment)
+			  if (res.Hit && res.Type == CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
 			  {
 				colorIDHit2 = props.Materials[seg.MatID].VisuMaterialIndex;
 				break;
@@ -983,7 +982,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
             try
             {
                 innerClip = CyMath.Geo2D.Poly2Clipper.Clip(
-                   Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.ctIntersection,
+                   Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.Intersection,
                    wrkUnion, new CyMath.Geo2D.Poly2Ex(innerPoly));
             }
             catch
@@ -1072,7 +1071,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			if(openingOverLaps.Count>0)
 			{
 				plList = CyMath.Geo2D.Poly2Clipper.Clip(
-					Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.ctDifference,
+					Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.Difference,
 					new CyMath.Geo2D.Poly2Ex(pl), openingOverLaps);
 			}
 			else

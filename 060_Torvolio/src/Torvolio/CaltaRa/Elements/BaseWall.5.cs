@@ -167,7 +167,7 @@ namespace Torvolio.CaltaRa.Elements
             else
               v.InsertPoly2(
                 this, p2, LineProperties.Default, HatchFillProperties.Empty,
-                V2DObjectBehaviorFlags.ObofNoMeasuring);
+                V2DObjectBehaviorFlags.None);
           }
           // The separator between layers i-1 and i uses the separator style of layer i-1; a
           // zero-length separator is skipped.
@@ -198,7 +198,7 @@ namespace Torvolio.CaltaRa.Elements
           if (j >= p.PointCount)
             j = 0;
           Intersection2.LineIntersectionResult lir = Intersection2.IntersectionTwoLines(p.Points[i], p.Points[j], current.p1, current.p2);
-          if (lir.Hit && lir.Type == Intersection2.LineIntersectionType.Overlay)
+          if (lir.Hit && lir.Type == Intersection2.LineIntersectionType.Collinear)
             return true;
         }
       }
@@ -233,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements
             // the default flags.
             if (bpk != null)
             {
-              bof = V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.ObofIgnoreDirection | V2DObjectBehaviorFlags.ObofNoSelecting;
+              bof = V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.ObofIgnoreDirection | V2DObjectBehaviorFlags.None;
               if (object.ReferenceEquals(current, bpk))
                 bof = V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.ObofNoHighlighting | V2DObjectBehaviorFlags.ObofIgnoreDirection;
             }
@@ -333,7 +333,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
 
                 Poly2List intersectionResult = Poly2Clipper.Clip(
-                  Poly2Clipper.OperationType.ctIntersection, new Poly2Ex(enclosedPoly), cuts);
+                  Poly2Clipper.OperationType.Intersection, new Poly2Ex(enclosedPoly), cuts);
                 if (intersectionResult != null && intersectionResult.Count > 0)
                 {
                   foreach (Poly2 p in intersectionResult)
@@ -396,7 +396,7 @@ namespace Torvolio.CaltaRa.Elements
                             break;
                           if (!Util.NearZero(p.Points[i2].GetDistanceTo(p.Points[i3])))
                             v.InsertLineSegment(
-                              this, p.Points[i2], p.Points[i3], props.RevealLineProps, V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.ObofNoSelecting);
+                              this, p.Points[i2], p.Points[i3], props.RevealLineProps, V2DObjectBehaviorFlags.ObofResponsibleForDrawing | V2DObjectBehaviorFlags.None);
                           if (p.Points[i3].OnLineSegment(topViewEdgesIntersected[idx1], topViewEdgesIntersected[idx2]) || p.Points[i3].NearEqual(current.p1))
                             break;
                           i2++;

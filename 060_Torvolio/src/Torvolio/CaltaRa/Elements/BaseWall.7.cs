@@ -15,7 +15,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Editing;
 using Torvolio.CyCore.Editing.AssignProperties;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.Layers;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
@@ -302,7 +301,7 @@ namespace Torvolio.CaltaRa.Elements
 			isClipped = false;
 			if (fireChangedEvent)
 			{
-				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Undeterminded, null);
+				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.None, null);
 			}
 		}
 
@@ -526,7 +525,7 @@ namespace Torvolio.CaltaRa.Elements
 			SubtractSolids(clipSolids);
 			if (clipSolids.Count > 0)
 			{
-				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.SurfacesModified, this, true);
+				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.GeometryChanged, this, true);
 			}
 		}
 
@@ -832,7 +831,7 @@ namespace Torvolio.CaltaRa.Elements
 		}
 		public override bool IsMutableBy(Modifications modification)
 		{
-			if (!Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, (Modifications.ModifyTrim | Modifications.ModifyExtend | Modifications.ModifySplit)))
+			if (!Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, (Modifications.Stretch | Modifications.Stretch | Modifications.Stretch)))
 			{
 				return true;
 			}
@@ -842,7 +841,7 @@ namespace Torvolio.CaltaRa.Elements
 		public override void UpdateModified(BaseObjectEventArgs eventArgs)
 		{
 			base.UpdateModified(eventArgs);
-			if (eventArgs.Description == BaseObjectEventDescription.DataModified || eventArgs.Description == BaseObjectEventDescription.MaterialModified)
+			if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged || eventArgs.Description == BaseObjectEventDescription.MaterialUpdated)
 			{
 				if (IsDormerWall)
 				{
@@ -1028,10 +1027,10 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				switch (eventArgs.EventArgs.Reason)
 				{
-						case DialogChangeReason.NewProperty:
+						case DialogChangeReason.NonVisualParamChanged:
 							UpdateGeometry();
 							break;
-						case DialogChangeReason.TranslateProperty:
+						case DialogChangeReason.VisualHelperChanged:
 							UpdateVisualizationObject();
 							break;
 				}

@@ -450,8 +450,8 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         args.PageDialog.Text = ResourceHelper.GetString("strWall");
         IList dialogData = AddDialogPages(args);
         args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
-        args.PageDialog.DefaultsEventHandling = PageEventHandlingType.CurrentPage;
-        args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+        args.PageDialog.DefaultsEventHandling = PageEventHandlingType.SelectedPageDataObject;
+        args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
         return dialogData;
     }
 
@@ -569,8 +569,8 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     {
         // Copy, move, rotate, scale and mirror are rejected here, because walls provide those
         // through their own overrides. Only shape edits of the center line pass.
-        return !FlagSet.AnyFlagsSet(modification, ReshapeModifications.Copy | ReshapeModifications.Move |
-            ReshapeModifications.Rotate | ReshapeModifications.Scale | ReshapeModifications.Mirror);
+        return !FlagSet.AnyFlagsSet(modification, ReshapeModifications.Move | ReshapeModifications.Move |
+            ReshapeModifications.Move | ReshapeModifications.Scale | ReshapeModifications.Scale);
     }
 
     /// <summary>
@@ -628,7 +628,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     {
         get
         {
-            return AllowedReshapeViews.Plan;
+            return AllowedReshapeViews.TopView;
         }
         set
         {
@@ -1098,7 +1098,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     /// <param name="e">Events args</param>
     private void ChangeWallDir_Click(object sender, EventArgs e)
     {
-        bool res = Document.DisableAllViewMans(ViewManEnableToggleFlags.Visu);
+        bool res = Document.DisableAllViewMans(ViewManEnableToggleFlags.Visualization);
         try
         {
             // The wall is mirrored about its own midpoint along its direction, which swaps start

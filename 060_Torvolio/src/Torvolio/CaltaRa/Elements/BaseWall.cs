@@ -10,7 +10,6 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Windows;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CySolid;
 using Torvolio.CyCatalog;
@@ -117,7 +116,7 @@ namespace Torvolio.CaltaRa.Elements
 				// The centre line is checked on its own, separately from Length, so a collapsed
 				// axis adds no zero-length, measurable segment.
 				if(!Util.NearZero(centerLine.p1.GetDistanceTo(centerLine.p2)))
-					viewMan.InsertLineSegment(this, centerLine.p1, centerLine.p2, LineProperties.Empty, V2DObjectBehaviorFlags.MEASURE_ENABLED);
+					viewMan.InsertLineSegment(this, centerLine.p1, centerLine.p2, LineProperties.Empty, V2DObjectBehaviorFlags.Measureable);
 				if(showInterimOutline)
 				{
 					// Draws the closed loop 0-1-2-3-0, so topViewEdges must hold at least four
@@ -150,7 +149,7 @@ namespace Torvolio.CaltaRa.Elements
 							poly.AddPoint(new Vector2(line2.p1.x, line2.p1.y));
 							// The markers go in the background so that the foreground outline
 							// lines stay on top of them.
-							viewMan.InsertPoly2(this, poly, bpt, bpu, V2DObjectBehaviorFlags.BACKGROUND);
+							viewMan.InsertPoly2(this, poly, bpt, bpu, V2DObjectBehaviorFlags.None);
 						}
 						if(endingWall!=null)
 						{
@@ -162,7 +161,7 @@ namespace Torvolio.CaltaRa.Elements
 							poly.AddPoint(new Vector2(lineEx.p2.x, lineEx.p2.y));
 							poly.AddPoint(new Vector2(line2.p2.x, line2.p2.y));
 							poly.AddPoint(new Vector2(line2.p1.x, line2.p1.y));
-							viewMan.InsertPoly2(this, poly, bpt, bpu, V2DObjectBehaviorFlags.BACKGROUND);
+							viewMan.InsertPoly2(this, poly, bpt, bpu, V2DObjectBehaviorFlags.None);
 						}
 					}
 				}

@@ -4,7 +4,6 @@ using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.Text;
@@ -12,7 +11,6 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Commands;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -207,22 +205,22 @@ namespace Torvolio.CaltaRa.Elements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.ChangedSingleValue:
+                    case DialogChangeReason.NonVisualParamChanged:
                         // A single value change reconstructs geometry only at update level 300 or
                         // higher. Below that the scene is only transformed.
                         this.UpdateWindow(false, (eventArgs.EventArgs.UpdateLevel >= 300), false);
                         break;
-                    case DialogChangeReason.ChangedMultipleValues:
+                    case DialogChangeReason.VisualHelperChanged:
                         this.UpdateWindow(true, true, false);
                         break;
-                    case DialogChangeReason.ChangedList:
+                    case DialogChangeReason.TextureTransformed:
                         // A list change only remaps materials without rebuilding geometry. This
                         // assumes both property sets exist.
                         this.SillProps.Materials.UpdateVisuMaterials(this.visualizationMaterials);
                         this.AdditionalElementsProps.Materials.UpdateVisuMaterials(this.visualizationMaterials);
                         this.UpdateSceneMaterials();
                         break;
-                    case DialogChangeReason.ResetValues:
+                    case DialogChangeReason.Unknown:
                         this.UpdateSceneMaterials();
                         break;
                 }
@@ -234,7 +232,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // Windows cannot be stretched or copied by these tools. Placement is handled by the
             // wall constraint below.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.EnforceLength | Modifications.AllowCopy | Modifications.AllowCopyByLine | Modifications.AllowCopyByArc))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Resize | Modifications.Copy | Modifications.Copy | Modifications.Copy))
                 return false;
             else
                 return true;
@@ -301,7 +299,7 @@ namespace Torvolio.CaltaRa.Elements
                     {
                         // Make clone the child object
                         Openings.BSillText copyText = null;
-                        if (text.IsMutableBy(Modifications.AllowCopy))
+                        if (text.IsMutableBy(Modifications.Copy))
                             copyText = text.Clone() as Openings.BSillText;
 
                         if (copyText != null)
@@ -359,7 +357,7 @@ namespace Torvolio.CaltaRa.Elements
 
             // The window handles preview updates itself, and the dialog does not touch the
             // preview.
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.NoTouch;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
             return retVal;
         }
@@ -957,7 +955,7 @@ namespace Torvolio.CaltaRa.Elements
                 // The text is removed without its own undo entry. If the top cloned undo object is
                 // this window, the text is reparented to that clone so undo restores it with the
                 // window.
-                this.objectDocument.Remove(sillText, Document.UndoMode.NoUndo);
+                this.objectDocument.Remove(sillText, Document.UndoMode.None);
                 if (this.Document.DocUndoManager.CurrentEntry != null)
                 {
                     Object cloned = this.Document.DocUndoManager.CurrentEntry.ClonedObjStack.Peek();

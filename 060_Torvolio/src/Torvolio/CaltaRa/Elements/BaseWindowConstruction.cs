@@ -158,18 +158,18 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				switch (eventArgs.EventArgs.Reason)
 				{
-					case DialogChangeReason.EditLast:
+					case DialogChangeReason.NonVisualParamChanged:
 						// indifferent change => update material if desired
 						UpdateWindowConstruction(false, eventArgs.EventArgs.UpdateLevel >= 300);
 						break;
-					case DialogChangeReason.CopyLast:
+					case DialogChangeReason.VisualHelperChanged:
 						UpdateWindowConstruction(eventArgs.EventArgs.UpdateLevel >= 500, true);
 						break;
-					case DialogChangeReason.ReferenceChange:
+					case DialogChangeReason.TextureTransformed:
 						// texture transformation changed => update texture transformations
 						SetupMaterialVisuals();
 						break;
-					case DialogChangeReason.CursorMove:
+					case DialogChangeReason.VisualHelperChanged:
 						// account for changed texture transforms
 						SetupMaterialVisuals();
 						break;
@@ -182,7 +182,7 @@ namespace Torvolio.CaltaRa.Elements
 
 		public override bool IsMutableBy(Modifications modification)
 		{
-			if (FlagSet.AnyFlagsSet(modification, Modifications.EditPoints | Modifications.Rotation | Modifications.Scale | Modifications.MirroringY))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.MoveVertex | Modifications.Rotate | Modifications.Scale | Modifications.MirrowY))
 				return false;
 			return true;
 		}
@@ -231,7 +231,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (origs.Contains(origSill))
 				return ok;
 			BSillText copiedSill = null;
-			if (origSill.IsMutableBy(Modifications.Translation))
+			if (origSill.IsMutableBy(Modifications.Move))
 				copiedSill = origSill.Clone() as BSillText;
 			if (copiedSill != null)
 			{
@@ -273,7 +273,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (args == null)
 				return null;
 			IList pages = this.AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Ignore;		
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;		
 			return pages;
 		}
 		#endregion

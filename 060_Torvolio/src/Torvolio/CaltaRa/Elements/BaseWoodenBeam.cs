@@ -11,7 +11,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Grids;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyGUI.Windows;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
@@ -23,11 +22,9 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyVisu;
 using Torvolio.CaltaRa.Elements.Grids;
 using Torvolio.CaltaRa.Model;
-using NcWoodenBeam = Torvolio.CyNcStruct.WoodenBeam;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyVisu.Public;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CyCore.Properties;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Editing;
 
@@ -119,7 +116,7 @@ namespace Torvolio.CaltaRa.Elements {
 			// In plan view a stretch-handle point is placed at the insertion point, and the solid
 			// is filled with the material's fill style.
 			if (viewMan is ViewManTopView) {
-				viewMan.InsertPoint(this, position, MarkerProperties.Default, V2DObjectBehaviorFlags.StretchHandle);
+				viewMan.InsertPoint(this, position, MarkerProperties.Default, V2DObjectBehaviorFlags.ReshapeHandlesVisible);
 			    InsertSolid2DRep(viewMan, new LineProperties(), BeamProps.Material.FillStyle);
 			}
 
@@ -127,7 +124,7 @@ namespace Torvolio.CaltaRa.Elements {
             // that it uses the absolute height, not the position's z plus Height.
             if (viewMan is ViewManSection) {
                 viewMan.InsertLineSegment(this, position, new Vector3(position.x, position.y, BeamProps.Height), LineProperties.Default,
-                    V2DObjectBehaviorFlags.Normal);
+                    V2DObjectBehaviorFlags.Default);
                 InsertSolid2DRep(viewMan, new LineProperties(), HatchFillProperties.Empty);
             }
 	    }

@@ -5,15 +5,11 @@ using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Commands;
-using Torvolio.CyCore.Entities;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Commands;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -407,9 +403,9 @@ namespace Torvolio.CaltaRa.Elements
 
 			IList pageGroupNames = AddDialogPages( args );
 
-			args.PageDialog.DataEventHandling = PageEventHandlingType.DefaultsAndPreview;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Data;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return pageGroupNames;
 		}

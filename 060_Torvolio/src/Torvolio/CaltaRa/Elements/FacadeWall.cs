@@ -14,18 +14,15 @@ using Torvolio.CyCore.Editing;
 using Torvolio.CyCore.Editing.AssignProperties;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Properties;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Windows;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyVisu.Public;
-using Bool = Torvolio.CyMath.Bool;
 
 namespace Torvolio.CaltaRa.Elements
 {
@@ -68,25 +65,25 @@ namespace Torvolio.CaltaRa.Elements
 
             if (viewMan is ViewManTopView) {
                 // An invisible center line still gives the wall stretch handles in plan.
-                viewMan.InsertLineSegment(this, centerLine.p1, centerLine.p2, LineProperties.Empty, V2DObjectBehaviorFlags.StretchHandle);
+                viewMan.InsertLineSegment(this, centerLine.p1, centerLine.p2, LineProperties.Empty, V2DObjectBehaviorFlags.ReshapeHandlesVisible);
 
                 LineProperties lineProperties = new LineProperties {
                                                                             PenStyle =
-                                                                                PenStyle.DashDotDash
+                                                                                PenStyle.DashDot
                                                                         };
 
                 // Wall sides 0 and 2 are outlined dash-dot-dash. Degenerate segments are skipped.
                 foreach (WallSegment wallSegment in wallSides[0].Segments) {
                     if (!wallSegment.p1.NearEqual(wallSegment.p2)) {
                         viewMan.InsertLineSegment(this, wallSegment.p1, wallSegment.p2, lineProperties,
-                            V2DObjectBehaviorFlags.Seelectable);
+                            V2DObjectBehaviorFlags.Selectable);
                     }
                 }
 
                 foreach (WallSegment wallSegment in wallSides[2].Segments) {
                     if (!wallSegment.p1.NearEqual(wallSegment.p2)) {
                         viewMan.InsertLineSegment(this, wallSegment.p1, wallSegment.p2, lineProperties,
-                            V2DObjectBehaviorFlags.Seelectable);
+                            V2DObjectBehaviorFlags.Selectable);
                     }
                 }
             }
@@ -137,9 +134,9 @@ namespace Torvolio.CaltaRa.Elements
 
             IList stripDialog = this.AddDialogPages(args);
 
-            args.PageDialog.DataEventHandling = PageEventHandlingType.OnDeactivation;
-            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FinalizeForAccept | PageEventHandlingType.OnActivation;
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject | PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
             return stripDialog;
         }

@@ -1,7 +1,6 @@
 using System;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Undo;
 using static Torvolio.CyCore.Document;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;

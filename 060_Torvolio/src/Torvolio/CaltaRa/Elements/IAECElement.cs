@@ -6,7 +6,6 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Model;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Materials;
 using Torvolio.PrilaZo;
 
 namespace Torvolio.CaltaRa.Elements

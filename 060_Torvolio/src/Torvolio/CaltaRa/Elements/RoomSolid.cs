@@ -322,10 +322,10 @@ namespace Torvolio.CaltaRa.Elements
 			// Check for deleted parent
 			if (eventArgs.Sender is BRoom)
 			{
-				if (eventArgs.Description == BaseObjectEventDescription.OnDelete)
+				if (eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)
 				{
 					// The parent room was deleted, so this solid is removed too.
-					Document.Remove(this, Document.UndoMode.UndoImpossible);
+					Document.Remove(this, Document.UndoMode.None);
 				}
 			}
 		}

@@ -7,10 +7,7 @@ using System.Windows.Forms;
 
 using System.Drawing.Design;
 
-using Torvolio.CyCore.Data;
-using Torvolio.CyCore.Undo;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Utility;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;

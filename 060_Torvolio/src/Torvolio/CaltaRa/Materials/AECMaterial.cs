@@ -396,9 +396,9 @@ namespace Torvolio.CaltaRa.Materials
 		public override IList PreparePageDialog(CyDialogPageArgs args)
 		{
 			args.PageDialog.Text = ResourceHelper.GetString("strAECMaterialDialogTitle");
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Page | PageEventHandlingType.Dialog;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Dialog;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.SelectedPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.SelectedPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return base.PreparePageDialog(args);
 		}
@@ -925,11 +925,11 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return materialData.name;
+                return materialData.Name;
             }
             set
             {
-                materialData.name = value;
+                materialData.Name = value;
             }
         }
         
@@ -937,7 +937,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.token;
+                return this.materialData.Token;
             }
         }
 
@@ -991,7 +991,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.rawDensity; 
+                return this.materialData.RawDensity; 
             }
         }
 
@@ -999,7 +999,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.weightDensity; 
+                return this.materialData.WeightDensity; 
             }
         }
 
@@ -1011,7 +1011,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.thermalConductivity;
+                return this.materialData.ThermalConductivity;
             }
         }
 
@@ -1019,7 +1019,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.specificThermalCapacity;
+                return this.materialData.SpecificThermalCapacity;
             }
         }
 
@@ -1027,7 +1027,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.diffusionResistanceMin;
+                return this.materialData.DiffusionResistanceMin;
             }
         }
 
@@ -1035,7 +1035,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.diffusionResistanceMax; 
+                return this.materialData.DiffusionResistanceMax; 
             }
         }
 
@@ -1047,7 +1047,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.compressiveStrength; 
+                return this.materialData.CompressiveStrength; 
             }
         }
 
@@ -1055,7 +1055,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.tensileStrength;
+                return this.materialData.TensileStrength;
             }
         }
 
@@ -1063,7 +1063,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.yieldPoint;
+                return this.materialData.YieldPoint;
             }
         }
 
@@ -1071,7 +1071,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.elasticModulus;
+                return this.materialData.ElasticModulus;
             }
         }
 
@@ -1079,7 +1079,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.shearModulus; 
+                return this.materialData.ShearModulus; 
             }
         }
 
@@ -1087,7 +1087,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.poissonRatio;
+                return this.materialData.PoissonRatio;
             }
         }
 
@@ -1095,7 +1095,7 @@ namespace Torvolio.CaltaRa.Materials
         {
             get
             {
-                return this.materialData.temperatureStrainRatio;
+                return this.materialData.TemperatureStrainRatio;
             }
         }
 

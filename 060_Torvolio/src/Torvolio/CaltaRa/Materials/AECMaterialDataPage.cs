@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Dialogs;
 using Infragistics.Win.Misc;
 using Infragistics.Win.UltraWinEditors;
 
@@ -113,11 +112,11 @@ namespace Torvolio.CaltaRa.Materials
         {
             // This guard stops re-entry while values are pushed into the controls, for example
             // from change events raised by those controls.
-            if (updatingDialogData) return UpdateDialogDataResult.None;
+            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
             var dialogData = Data as AECMaterialData;
             // Any Data other than AECMaterialData is reported as an error instead of being
             // ignored.
-            if (dialogData == null) return UpdateDialogDataResult.Error;
+            if (dialogData == null) return UpdateDialogDataResult.DataTypeInvalid;
 
             // The flag is reset only on the normal path. If a setter throws, it stays true and
             // later calls return None.
@@ -127,41 +126,41 @@ namespace Torvolio.CaltaRa.Materials
             // the controls.
             if (updateDialogData)
             {
-                dialogData.m_strName = edtName.Text;
-                dialogData.m_strToken = edtToken.Text;
-                dialogData.m_dbRawDensity = numRawDensity.Value;
-                dialogData.m_dbWeightDensity = numWeightDensity.Value;
-                dialogData.m_dbThermalConductivity = numThermalConductivity.Value;
-                dialogData.m_dbSpecificThermalCapacity = numSpecificThermalCapacity.Value;
-                dialogData.m_dbDiffusionResistanceMin = numDiffusionResistanceMin.Value;
-                dialogData.m_dbDiffusionResistanceMax = numDiffusionResistanceMax.Value;
-                dialogData.m_dbCompressiveStrength = numCompressiveStrength.Value;
-                dialogData.m_dbTensileStrength = numTensileStrength.Value;
-                dialogData.m_dbYieldPoint = numYieldPoint.Value;
-                dialogData.m_dbElasticModulus = numElasticModulus.Value;
-                dialogData.m_dbShearModulus = numShearModulus.Value;
-                dialogData.m_dbPoissonRatio = numPoissonRatio.Value;
-                dialogData.m_dbTemperatureStrainRatio = numTemperatureStrainRatio.Value;
-                retVal = UpdateDialogDataResult.Updated;
+                dialogData.Name = edtName.Text;
+                dialogData.Token = edtToken.Text;
+                dialogData.RawDensity = numRawDensity.Value;
+                dialogData.WeightDensity = numWeightDensity.Value;
+                dialogData.ThermalConductivity = numThermalConductivity.Value;
+                dialogData.SpecificThermalCapacity = numSpecificThermalCapacity.Value;
+                dialogData.DiffusionResistanceMin = numDiffusionResistanceMin.Value;
+                dialogData.DiffusionResistanceMax = numDiffusionResistanceMax.Value;
+                dialogData.CompressiveStrength = numCompressiveStrength.Value;
+                dialogData.TensileStrength = numTensileStrength.Value;
+                dialogData.YieldPoint = numYieldPoint.Value;
+                dialogData.ElasticModulus = numElasticModulus.Value;
+                dialogData.ShearModulus = numShearModulus.Value;
+                dialogData.PoissonRatio = numPoissonRatio.Value;
+                dialogData.TemperatureStrainRatio = numTemperatureStrainRatio.Value;
+                retVal = UpdateDialogDataResult.DataValidated;
             }
             else
             {
-                edtName.Text = dialogData.m_strName;
-                edtToken.Text = dialogData.m_strToken;
-                numRawDensity.Value = dialogData.m_dbRawDensity;
-                numWeightDensity.Value = dialogData.m_dbWeightDensity;
-                numThermalConductivity.Value = dialogData.m_dbThermalConductivity;
-                numSpecificThermalCapacity.Value = dialogData.m_dbSpecificThermalCapacity;
-                numDiffusionResistanceMin.Value = dialogData.m_dbDiffusionResistanceMin;
-                numDiffusionResistanceMax.Value = dialogData.m_dbDiffusionResistanceMax;
-                numCompressiveStrength.Value = dialogData.m_dbCompressiveStrength;
-                numTensileStrength.Value = dialogData.m_dbTensileStrength;
-                numYieldPoint.Value = dialogData.m_dbYieldPoint;
-                numElasticModulus.Value = dialogData.m_dbElasticModulus;
-                numShearModulus.Value = dialogData.m_dbShearModulus;
-                numPoissonRatio.Value = dialogData.m_dbPoissonRatio;
-                numTemperatureStrainRatio.Value = dialogData.m_dbTemperatureStrainRatio;
-                retVal = UpdateDialogDataResult.Set;
+                edtName.Text = dialogData.Name;
+                edtToken.Text = dialogData.Token;
+                numRawDensity.Value = dialogData.RawDensity;
+                numWeightDensity.Value = dialogData.WeightDensity;
+                numThermalConductivity.Value = dialogData.ThermalConductivity;
+                numSpecificThermalCapacity.Value = dialogData.SpecificThermalCapacity;
+                numDiffusionResistanceMin.Value = dialogData.DiffusionResistanceMin;
+                numDiffusionResistanceMax.Value = dialogData.DiffusionResistanceMax;
+                numCompressiveStrength.Value = dialogData.CompressiveStrength;
+                numTensileStrength.Value = dialogData.TensileStrength;
+                numYieldPoint.Value = dialogData.YieldPoint;
+                numElasticModulus.Value = dialogData.ElasticModulus;
+                numShearModulus.Value = dialogData.ShearModulus;
+                numPoissonRatio.Value = dialogData.PoissonRatio;
+                numTemperatureStrainRatio.Value = dialogData.TemperatureStrainRatio;
+                retVal = UpdateDialogDataResult.DialogUpdated;
             }
             // The flag is cleared after both directions so that later user edits are processed
             // again.
@@ -277,22 +276,22 @@ namespace Torvolio.CaltaRa.Materials
             // numTemperatureStrainRatio
             // 
             this.numTemperatureStrainRatio.BackColor = System.Drawing.Color.Transparent;
-            this.numTemperatureStrainRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
+            this.numTemperatureStrainRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
             this.numTemperatureStrainRatio.LabelWidth = 48;
             resources.ApplyResources(this.numTemperatureStrainRatio, "numTemperatureStrainRatio");
             this.numTemperatureStrainRatio.MaxValue = 100000D;
             this.numTemperatureStrainRatio.Name = "numTemperatureStrainRatio";
-            this.numTemperatureStrainRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.FloatingPort;
+            this.numTemperatureStrainRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // numPoissonRatio
             // 
             this.numPoissonRatio.BackColor = System.Drawing.Color.Transparent;
-            this.numPoissonRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
+            this.numPoissonRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
             this.numPoissonRatio.LabelWidth = 48;
             resources.ApplyResources(this.numPoissonRatio, "numPoissonRatio");
             this.numPoissonRatio.MaxValue = 100000D;
             this.numPoissonRatio.Name = "numPoissonRatio";
-            this.numPoissonRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.FloatingPort;
+            this.numPoissonRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // lblShearModulus
             // 
@@ -382,7 +381,7 @@ namespace Torvolio.CaltaRa.Materials
             // numDiffusionResistanceMax
             // 
             this.numDiffusionResistanceMax.BackColor = System.Drawing.Color.Transparent;
-            this.numDiffusionResistanceMax.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
+            this.numDiffusionResistanceMax.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
             this.numDiffusionResistanceMax.LabelWidth = 48;
             resources.ApplyResources(this.numDiffusionResistanceMax, "numDiffusionResistanceMax");
             this.numDiffusionResistanceMax.MaxValue = 100000D;
@@ -391,7 +390,7 @@ namespace Torvolio.CaltaRa.Materials
             // numDiffusionResistanceMin
             // 
             this.numDiffusionResistanceMin.BackColor = System.Drawing.Color.Transparent;
-            this.numDiffusionResistanceMin.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
+            this.numDiffusionResistanceMin.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
             this.numDiffusionResistanceMin.LabelWidth = 48;
             resources.ApplyResources(this.numDiffusionResistanceMin, "numDiffusionResistanceMin");
             this.numDiffusionResistanceMin.MaxValue = 100000D;
@@ -404,7 +403,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numSpecificThermalCapacity, "numSpecificThermalCapacity");
             this.numSpecificThermalCapacity.MaxValue = 100000D;
             this.numSpecificThermalCapacity.Name = "numSpecificThermalCapacity";
-            this.numSpecificThermalCapacity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpecificHeat;
+            this.numSpecificThermalCapacity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ThermalCapacity;
             // 
             // edtToken
             // 
@@ -437,7 +436,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numWeightDensity, "numWeightDensity");
             this.numWeightDensity.MaxValue = 100000D;
             this.numWeightDensity.Name = "numWeightDensity";
-            this.numWeightDensity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DynamicViscosity;
+            this.numWeightDensity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.WeightDensity;
             // 
             // lblWeightDensity
             // 

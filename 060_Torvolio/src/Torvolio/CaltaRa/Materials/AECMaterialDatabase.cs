@@ -4,7 +4,6 @@ using System.Collections;
 using System.Windows.Forms;
 using System.Collections.Specialized;
 
-using Torvolio.CyGUI.Dialogs;
 using Torvolio.PrilaZo.Configuration;
 
 namespace Torvolio.CaltaRa.Materials
@@ -74,7 +73,7 @@ namespace Torvolio.CaltaRa.Materials
                 }
                 else  // nope, standard config location it is
                 {
-                    defaultsConfig = new CyConfig(ResourceHelper.GetString("strMaterialDefaultsFileName"), false, CyConfigStorageType.User);
+                    defaultsConfig = new CyConfig(ResourceHelper.GetString("strMaterialDefaultsFileName"), false, CyConfigStorageType.LocalUserAppData);
                 }
             }
             catch (Exception exc)
@@ -91,7 +90,7 @@ namespace Torvolio.CaltaRa.Materials
             {
                 // Only non-null Reference options are kept. SortedList.Add throws on a duplicate
                 // ItemName, so the defaults file must not repeat a key.
-                if (option.ValueType == CyConfigValueType.Reference && option.Value != null)
+                if (option.ValueType == CyConfigValueType.SystemString && option.Value != null)
                     defaultHash.Add(option.ItemName, option.Value);
             }
         }
@@ -127,7 +126,7 @@ namespace Torvolio.CaltaRa.Materials
                 }
                 else  // nope, standard config location it is
                 {
-                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.User);
+                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.LocalUserAppData);
                 }
             }
             catch (Exception exc)
@@ -163,7 +162,7 @@ namespace Torvolio.CaltaRa.Materials
                 }
                 else  // nope, standard config location it is
                 {
-                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.User);
+                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.LocalUserAppData);
                 }
             }
             catch (Exception exc)

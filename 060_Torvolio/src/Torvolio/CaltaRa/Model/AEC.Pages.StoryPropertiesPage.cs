@@ -98,11 +98,11 @@ namespace Torvolio.CaltaRa.Model
             // Re-entrancy guard: setting editor values below can raise change events that call
             // back in here.
             if (updatingDialogData)
-                return UpdateDialogDataResult.Unknown;
+                return UpdateDialogDataResult.NoOperation;
             
             StoryProperties data = base.Data as StoryProperties;
             if (data == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
             Torvolio.CaltaRa.Elements.BaseCeiling aufboden = null;
             BStory parent = data.Parent as BStory;
             if (parent != null)
@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Model
                     mEdit_FewDeckenGEDK.Value = data.CeilingHeightPreset;
                 }
                 mEdit_FewFormHeight.Value = data.PanelingThicknessPreset;
-                result = UpdateDialogDataResult.Write;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -153,7 +153,7 @@ namespace Torvolio.CaltaRa.Model
                     data.Level = m_DoubleDecke - data.Height;
                     mEdit_FewHeightLevel.Value = data.Level;
                 }
-                result = UpdateDialogDataResult.Read;
+                result = UpdateDialogDataResult.DataValidated;
             }
             updatingDialogData = false;
             return result;
@@ -235,7 +235,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEditStoryHeight.MaxValue = 1000D;
             this.mEditStoryHeight.MinValue = 0.01;
             this.mEditStoryHeight.Name = "numStoryHeight";
-            this.mEditStoryHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.mEditStoryHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // mEditClearHeight
             // 
@@ -245,7 +245,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEditClearHeight.MaxValue = 1000D;
             this.mEditClearHeight.MinValue = 0.01;
             this.mEditClearHeight.Name = "numClearHeight";
-            this.mEditClearHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.mEditClearHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // chk_FewAutomaticHeight
             // 
@@ -265,7 +265,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewHeightLevel.MaxValue = 1000D;
             this.mEdit_FewHeightLevel.MinValue = -1000D;
             this.mEdit_FewHeightLevel.Name = "numLevel";
-            this.mEdit_FewHeightLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.mEdit_FewHeightLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbl_FewHeight
             // 
@@ -279,7 +279,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewHeight.MaxValue = 1000D;
             this.mEdit_FewHeight.MinValue = 0.01;
             this.mEdit_FewHeight.Name = "numHeight";
-            this.mEdit_FewHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.mEdit_FewHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // uTextE_FewName
             // 
@@ -313,7 +313,7 @@ namespace Torvolio.CaltaRa.Model
             resources.ApplyResources(this.mEdit_FewFormHeight, "numPanelingThickness");
             this.mEdit_FewFormHeight.MaxValue = 1D;
             this.mEdit_FewFormHeight.Name = "numPanelingThickness";
-            this.mEdit_FewFormHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.mEdit_FewFormHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 
             // 
             // mEdit_FewSkale
@@ -323,7 +323,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewSkale.MaxValue = 10D;
             this.mEdit_FewSkale.MinValue = 0.001D;
             this.mEdit_FewSkale.Name = "numFloorHeight";
-            this.mEdit_FewSkale.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.mEdit_FewSkale.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // lbl_FewDeckenGEDK
             // 
@@ -337,7 +337,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewDeckenGEDK.MaxValue = 10D;
             this.mEdit_FewDeckenGEDK.MinValue = 0.001D;
             this.mEdit_FewDeckenGEDK.Name = "numCeilingHeight";
-            this.mEdit_FewDeckenGEDK.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.mEdit_FewDeckenGEDK.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbl_FewSkale
             // 

@@ -209,7 +209,7 @@ namespace Torvolio.CaltaRa.Model
             }
             StoryTransferPropertiesPage page = new StoryTransferPropertiesPage();
             page.SetDataReference(this);
-            page.ListImage = ResourceHelper.LoadBitmap("imgStoryTransferProps32");
+            page.ListImage = Torvolio.CaltaRa.ResourceHelper.LoadBitmap("imgStoryTransferProps32");
             if (args.ParentPageNode != null)
             {
                 args.ParentPageNode.PageNodes.Add(page);

@@ -45,24 +45,24 @@ namespace Torvolio.CaltaRa.Model
 			// Re-entry guard: setting control values can raise change events that call back into
 			// this method; without the flag the transfer would recurse or overwrite the data
 			// half-way.
-			if (updatingDialogData) return UpdateDialogDataResult.Ignored;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 			updatingDialogData = true;
 			ApartmentProperties roomProperties = Data as ApartmentProperties;
 			// The flag is cleared before the early return, otherwise every later call would be
 			// ignored.
-			if (roomProperties == null) { updatingDialogData = false; return UpdateDialogDataResult.Error; }
+			if (roomProperties == null) { updatingDialogData = false; return UpdateDialogDataResult.DataTypeInvalid; }
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
 			{
 				txtName.Text = roomProperties.ObjectName;
 				chkIsEnclosed.Checked = roomProperties.IsEnclosed;
-				result = UpdateDialogDataResult.DataTransferredToControls;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
 				roomProperties.ObjectName = txtName.Text;
 				roomProperties.IsEnclosed = chkIsEnclosed.Checked;
-				result = UpdateDialogDataResult.DataTransferredToBaseObject;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			updatingDialogData = false;
 			return result;

@@ -146,7 +146,7 @@ namespace Torvolio.CaltaRa.Model
             // Rebuild terrain if needed
             if (eventArgs.Sender == this)
             {
-                if (eventArgs.Description == BaseObjectEventDescription.obedLevel && eventArgs.Reactive == false)
+                if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged && eventArgs.Reactive == false)
                 {
                     BEnvironment env = AECManager.GetEnvironment(objectDocument);
                     if (env != null && env.Terrain.TerrainObject != null)
@@ -169,15 +169,15 @@ namespace Torvolio.CaltaRa.Model
         {
             switch (nameCase)
             {
-            case Torvolio.CyGUI.Base.TypeNameCase.SINGULAR:
+            case Torvolio.CyGUI.Base.TypeNameCase.Singular:
                 {
                     return ResourceHelper.GetString("strBuildingSingular");
                 }
-            case Torvolio.CyGUI.Base.TypeNameCase.PLURAL:
+            case Torvolio.CyGUI.Base.TypeNameCase.Plural:
                 {
                     return ResourceHelper.GetString("strBuildingPlural");
                 }
-            case Torvolio.CyGUI.Base.TypeNameCase.GENITIVE:
+            case Torvolio.CyGUI.Base.TypeNameCase.Genitive:
                 {
                     return ResourceHelper.GetString("strBuildingGenitive");
                 }
@@ -200,13 +200,12 @@ namespace Torvolio.CaltaRa.Model
 
             switch (eventArgs.Description)
             {
-            case BaseObjectEventDescription.obedUndoDelete:
-            case BaseObjectEventDescription.obedUndoAdd:
-            case BaseObjectEventDescription.obedReorderedChildrenRemoved:
+            case BaseObjectEventDescription.ObjectUndoRemoved:
+            case BaseObjectEventDescription.ObjectUndoChanged:
             {
                 // Undo of add or delete first removes all stories without undo, and then the
                 // restored building reinserts its own stories.
-                RemoveAllStories(Document.UndoMode.Without);
+                RemoveAllStories(Document.UndoMode.None);
                 BBuilding undoBuilding = eventArgs.Data as BBuilding;
                 if(undoBuilding != null)
                 {
@@ -214,7 +213,7 @@ namespace Torvolio.CaltaRa.Model
                 }
                 break;
             }
-            case BaseObjectEventDescription.obedReorderedChildrenAdded:
+            case BaseObjectEventDescription.ObjectUndoInserted:
                 this.UndoEventHandler(eventArgs);
                 break;
             }
@@ -435,7 +434,7 @@ namespace Torvolio.CaltaRa.Model
                         actMap.ActiveFoil = _currentStory.CurrentFoil;
                         if (foilChanged)
                         {
-                            objectDocument.UpdateAllViews(ViewUpdateReason.ActiveFoilChanged, actMap);
+                            objectDocument.UpdateAllViews(ViewUpdateReason.ViewSettings, actMap);
                         }
                     }
                 }
@@ -498,9 +497,8 @@ namespace Torvolio.CaltaRa.Model
 
                         // ext --> "extruded"
                         if (planeCont.UserValidation(
-                            Poly3.UserValidationFlags.CheckSize |
-                            Poly3.UserValidationFlags.CheckIntersectionSelf |
-                            Poly3.UserValidationFlags.CheckWathlingsDirection,
+                            Poly3.UserValidationFlags.ZeroSize |
+                            Poly3.UserValidationFlags.SelfIntersecting,
                             false
                             ))
                         {
@@ -1075,7 +1073,7 @@ namespace Torvolio.CaltaRa.Model
             bool enableAfterwardsDialog = Document.DisableAllViewMans(ViewMan.DefaultViewManUpdateFlags);
             BEnvironment env = AECManager.GetEnvironment(Document);
 
-            Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Undo, ResourceHelper.GetString("strNewStory"));
+            Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, ResourceHelper.GetString("strNewStory"));
             // The new story's level starts at the source story's level and moves by this offset.
             // Above, it moves up by the source story's height; below, it moves down by the new
             // story's own height. Example: source at 3.0 with height 2.8 and adding above gives
@@ -1232,7 +1230,7 @@ namespace Torvolio.CaltaRa.Model
                         ((BMeasure)baseObject).InsertionBeforeUpdate = true;
                     }
                     // Insert copied _objects into new foil.
-                    Document.Insert(newFoil, null, Document.UndoMode.Without);
+                    Document.Insert(newFoil, null, Document.UndoMode.None);
 
                     foreach (IBaseObject baseObject in measures)
                     {
@@ -1263,7 +1261,7 @@ namespace Torvolio.CaltaRa.Model
                             BRoom room = newStory.Rooms[n];
 
                             // Insert the room and the floor into the new foils
-                            Document.Insert(room, newFoil, Document.UndoMode.Without);
+                            Document.Insert(room, newFoil, Document.UndoMode.None);
 
                             // This takes the source room at the same index as the new room, so the
                             // two room lists have to stay in the same order.
@@ -1283,7 +1281,7 @@ namespace Torvolio.CaltaRa.Model
                     }
                 }
 
-                BaseObjectEventArgs eventArgs = new BaseObjectEventArgs(this, BaseObjectEventDescription.obedModified, null, false);
+                BaseObjectEventArgs eventArgs = new BaseObjectEventArgs(this, BaseObjectEventDescription.Modified, null, false);
                 foreach(BRoom room in newStory.Rooms)
                 {
                     room.Floor.UpdateModified(eventArgs);
@@ -1292,7 +1290,7 @@ namespace Torvolio.CaltaRa.Model
                 CurrentStory = newStory;
                 newStory.UpdateCeiling();
                 // Insert the new story into the parent foil.
-                Document.Insert(newStory, Foil, Document.UndoMode.With); // let the undo buffer run a backup
+                Document.Insert(newStory, Foil, Document.UndoMode.CreateItem); // let the undo buffer run a backup
                 Document.DocUndoManager.CloseEntry();
 
                 foreach (IBaseObject chimney in env.GetObjects(ObjectSearchScope.GivenObject, this, typeof(Torvolio.CaltaRa.Elements.BaseChimney)))
@@ -1364,8 +1362,8 @@ namespace Torvolio.CaltaRa.Model
                 {
                     BFoil foil = (BFoil)baseObj;
                     // .. and then remove later without generating undo entries
-                    newStory.RemoveFoil(foil, true, Document.UndoMode.Without);
-                    Document.Remove(foil, Document.UndoMode.Without, false, false);
+                    newStory.RemoveFoil(foil, true, Document.UndoMode.None);
+                    Document.Remove(foil, Document.UndoMode.None, false, false);
                 }
                 deleteList.Clear();
 
@@ -1377,7 +1375,7 @@ namespace Torvolio.CaltaRa.Model
                 if (newStory.Foil != null)
                 {
                     // Remove the new story from the parent foil.
-                    Document.Remove(newStory, Document.UndoMode.Without, false, false);
+                    Document.Remove(newStory, Document.UndoMode.None, false, false);
                 }
 
                 // The entry may still be open when the exception is thrown before CloseEntry, so
@@ -1469,7 +1467,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 BStory newStory = new BStory(Document, this, story.Props, this.Props.BaseLevel, true);
 
-                Document.Insert(newStory, Foil, Document.UndoMode.Without); // Let the undo buffer make a backup
+                Document.Insert(newStory, Foil, Document.UndoMode.None); // Let the undo buffer make a backup
                 _currentStory = newStory;
                 Torvolio.CyCore.Application.ActiveViewMap.ActiveFoil = newStory.CurrentFoil;
                 _stories.Add(newStory);
@@ -1551,7 +1549,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 // When undoing a deletion, UndoInsert avoids a refresh that would call this
                 // handler again.
-                if (eventArgs != null &&  eventArgs.Description == BaseObjectEventDescription.obedReorderedChildrenAdded)
+                if (eventArgs != null &&  eventArgs.Description == BaseObjectEventDescription.ObjectUndoInserted)
                 {
                     // when undoing a deletion then do not insert in document - might cause a refresh (user screen) which would repeat
                     // this method in a loop but we use 'undo - insert' to avoid the refresh
@@ -1559,7 +1557,7 @@ namespace Torvolio.CaltaRa.Model
                 }
                 else
                 {
-                    Document.Insert(story, sourceFoil, Document.UndoMode.Without);
+                    Document.Insert(story, sourceFoil, Document.UndoMode.None);
                     story.InsertAllFoils();
                 }
             }

@@ -290,9 +290,9 @@ namespace Torvolio.CaltaRa.Model
 				return;
 
 			//an undo entry with more children can be opened here
-			if (undoMode == Document.UndoMode.CreateUndoEntry)
+			if (undoMode == Document.UndoMode.CreateItem)
 				this.Document.DocUndoManager.OpenEntry(
-				  CyCore.UndoRedo.UndoManager.UndoType.DeleteBObject,
+				  CyCore.UndoRedo.UndoManager.UndoType.Deleted,
 				  ResourceHelper.GetString("strBuildingSingular"));
 
 			//remove the building from this list
@@ -302,7 +302,7 @@ namespace Torvolio.CaltaRa.Model
 			this.Document.Remove(building, undoMode);
 
 			//close the undo entry, not the entire document
-			if (undoMode == Document.UndoMode.CreateUndoEntry)
+			if (undoMode == Document.UndoMode.CreateItem)
 				this.Document.DocUndoManager.CloseEntry();
 
 			//after deleting the current building, the property CurrentBuilding

@@ -1,13 +1,10 @@
 using System;
 using System.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Interfaces;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Dialogs;
 using Torvolio.CyMath;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
@@ -383,14 +380,14 @@ namespace Torvolio.CaltaRa.Model
       {
         // The Updating result tells the caller that a re-entrant call was ignored. Setting control
         // values below can raise events that call back in here.
-        return UpdateDialogDataResult.Updating;
+        return UpdateDialogDataResult.NoOperation;
       }
       var data = Data as RoomProperties;
       if (data == null)
       {
         // A page without RoomProperties data cannot load or save, and the guard flag is left
         // unset.
-        return UpdateDialogDataResult.Failure;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
       // The flag must be reset on every path after this point. An exception before the reset
       // leaves the page stuck returning Updating.
@@ -411,7 +408,7 @@ namespace Torvolio.CaltaRa.Model
         txtNotice.Text = data.Notice; 
         // Loading the controls reports InProgress, not Success. Only the save path reports
         // Success.
-        result = UpdateDialogDataResult.InProgress;
+        result = UpdateDialogDataResult.DialogUpdated;
 
         // setup apartment controls
         if (!bHasApartments)
@@ -490,7 +487,7 @@ namespace Torvolio.CaltaRa.Model
           }
         }
         // Success is only reported from the save branch.
-        result = UpdateDialogDataResult.Success;
+        result = UpdateDialogDataResult.DataValidated;
       }
       // Resetting here re-enables later calls from outside the UI refresh.
       updatingDialogData = false;

@@ -485,9 +485,9 @@ namespace Torvolio.CaltaRa.Model
 			args.PageDialog.Text = Props.ObjectName;
 			IList result = AddDialogPages (args);
 
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Validate;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Validate;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Validate;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return result;
 		}
@@ -515,7 +515,7 @@ namespace Torvolio.CaltaRa.Model
 			base.OnDocumentUndoRedo (sender, undoRedoData);
 
 			if (undoRedoData == null || undoRedoData.UndoRedoEntry == null
-				|| undoRedoData.UndoRedoEntry.TheType != UndoManager.UndoType.FromEdit)
+				|| undoRedoData.UndoRedoEntry.TheType != UndoManager.UndoType.Changed)
 			{
 				return;
 			}
@@ -942,7 +942,7 @@ namespace Torvolio.CaltaRa.Model
 			}
 			// The room is extruded from Level up by the story height, or by 10 when there is no
 			// story or its height is not positive.
-			volumeSolid.PolyBox (new Poly3 (contourPoly, z), new Poly3 (contourPoly, z + roomHeight), Solid.PolyBoxAutoFaceOrientation.SidesFaceLeft);
+			volumeSolid.PolyBox (new Poly3 (contourPoly, z), new Poly3 (contourPoly, z + roomHeight), Solid.PolyBoxAutoFaceOrientation.CenterOnly);
 		}
 
 		/// <summary>

@@ -9,7 +9,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyCore.Text;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Base;
 using Torvolio.CySolid;
 
 namespace Torvolio.CaltaRa.Model
@@ -51,7 +50,7 @@ namespace Torvolio.CaltaRa.Model
 			}
 			// Any transformation is refused even when the base allows it, so the label only moves
 			// when its room changes.
-			if (FlagSet.AnyFlagsSet(modification, Modifications.Transformation))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Transform))
 			{
 				return false;
 			}
@@ -134,7 +133,7 @@ namespace Torvolio.CaltaRa.Model
 
 					// Tell the room through wq before it is deleted, while the room is still
 					// reachable through Parent.
-					case BaseObjectEventDescription.ObjectDeleting:
+					case BaseObjectEventDescription.ObjectDeleted:
 					{
 						if (this.Parent is BRoom)
 						{

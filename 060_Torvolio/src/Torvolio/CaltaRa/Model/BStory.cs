@@ -711,7 +711,7 @@ namespace Torvolio.CaltaRa.Model
 					ceiling.UpdateModified(new BaseObjectEventArgs(this, BaseObjectEventDescription.Moved, null));
 				}
 			}
-			if (eventArgs.Description == BaseObjectEventDescription.PropertiesApplyingData)
+			if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged)
 			{
 				// Views are disabled during the update and enabled again only if this call
 				// disabled them.
@@ -971,13 +971,13 @@ namespace Torvolio.CaltaRa.Model
 			switch (eventArgs.Description)
 			{
 				case BaseObjectEventDescription.Removed:
-				case BaseObjectEventDescription.Cut:
+				case BaseObjectEventDescription.ObjectDocRemoved:
 				{
 					// Removing or cutting the storey also takes its layers out, without undo.
-					this.RemoveAllFoils(Document.UndoMode.IgnoreUndo);
+					this.RemoveAllFoils(Document.UndoMode.None);
 					break;
 				}
-				case BaseObjectEventDescription.Restored:
+				case BaseObjectEventDescription.ObjectUndoInserted:
 				{
 					this.reinsertFoils = true;
 					break;
@@ -1004,8 +1004,8 @@ namespace Torvolio.CaltaRa.Model
 			}
 			IList pages = this.AddDialogPages(args);
 			// The dialog's data and defaults are handled by this class.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Custom;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Custom;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
 			return pages;
 		}
 

@@ -12,7 +12,6 @@ using Torvolio.CyCatalog;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Views;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Layers;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.Serialization;
 

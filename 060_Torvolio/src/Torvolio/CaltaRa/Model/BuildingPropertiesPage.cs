@@ -57,7 +57,7 @@ namespace Torvolio.CaltaRa.Model
 			// Guard against re-entry: a nested call while an update is running returns Successful
 			// at once.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.Successful;
+				return UpdateDialogDataResult.NoOperation;
 			updatingDialogData = true;
 
 			BuildingProperties data = base.Data as BuildingProperties;
@@ -66,7 +66,7 @@ namespace Torvolio.CaltaRa.Model
 				// The flag must be reset on every exit path, or every later update would return
 				// early.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.Unsuccessful;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
             UpdateDialogDataResult result;
@@ -76,7 +76,7 @@ namespace Torvolio.CaltaRa.Model
 				txtName.Text = data.ObjectName;
 				chkClipAgainstTerrain.Checked = data.ClipAgainstTerrain;
 
-				result = UpdateDialogDataResult.DataUpdated;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{

@@ -157,8 +157,8 @@ namespace Torvolio.CaltaRa.Model
 
             // The split height is formatted with one decimal in the current UI culture, so both
             // labels show the same value the areas were split at.
-            this.lblNetAreaUpper.Text = string.Format(ResourceHelper.GetString("strNetAreaUpper"), BRoom.SplitHeightDIN277.ToString("F1", Application.CurrentCulture));
-            this.lblNetAreaLower.Text = string.Format(ResourceHelper.GetString("strNetAreaLower"), BRoom.SplitHeightDIN277.ToString("F1", Application.CurrentCulture));
+            this.lblNetAreaUpper.Text = string.Format(ResourceHelper.GetString("strNetAreaUpper"), BRoom.SplitHeightDIN277.ToString("F1", System.Windows.Forms.Application.CurrentCulture));
+            this.lblNetAreaLower.Text = string.Format(ResourceHelper.GetString("strNetAreaLower"), BRoom.SplitHeightDIN277.ToString("F1", System.Windows.Forms.Application.CurrentCulture));
 
             RoomAreaProperties props = this.Data as RoomAreaProperties;
             BRoom broom = null;
@@ -203,12 +203,12 @@ namespace Torvolio.CaltaRa.Model
         {
             // This reentrancy barrier prevent recursive calls to UpdateDialogData when all
             // component events are unhooked. Having them unhooked will lead to a performance leap.
-            if (updatingDialogData) return UpdateDialogDataResult.Success;
+            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 
             RoomAreaProperties props = this.Data as RoomAreaProperties;
 
             if (props == null)
-                return UpdateDialogDataResult.UnknownError;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             // Raise reentrancy barrier
             updatingDialogData = true;
@@ -236,7 +236,7 @@ namespace Torvolio.CaltaRa.Model
                 // throw.
                 this.cboBounds.SelectedIndex = (int)props.Bounds;
 
-                result = UpdateDialogDataResult.Inactive;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -256,7 +256,7 @@ namespace Torvolio.CaltaRa.Model
                 // BoundaryType.
                 props.Bounds = (RoomAreaProperties.BoundaryType)this.cboBounds.SelectedIndex;
 
-                result = UpdateDialogDataResult.Updated;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             // Lower reentrancy barrier

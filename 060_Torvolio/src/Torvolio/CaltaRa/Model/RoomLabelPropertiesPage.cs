@@ -11,7 +11,7 @@ using Torvolio.CyCore;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Controls.ControlListView;
+using Torvolio.CyGUI.Controls.ComboListView;
 
 namespace Torvolio.CaltaRa.Model
 {
@@ -93,13 +93,13 @@ namespace Torvolio.CaltaRa.Model
         {
             // This reentrancy barrier prevent recursive calls to UpdateDialogData when all
             // component events are unhooked. Having them unhooked will lead to a performance leap.
-            if (updatingDialogData) return UpdateDialogDataResult.Success;
+            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 
             // Get the properties entity reference
             RoomLabelProperties props = this.Data as RoomLabelProperties;
 
             if (props == null)
-                return UpdateDialogDataResult.UnknownError;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             // Raise reentrancy barrier
             updatingDialogData = true;
@@ -113,7 +113,7 @@ namespace Torvolio.CaltaRa.Model
                 // current enum and properties.
                 this.comboListViewControl.Items.Clear();
                 AddComboListViewItems(props);
-                result = UpdateDialogDataResult.Inactive;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -143,7 +143,7 @@ namespace Torvolio.CaltaRa.Model
                         props.SetLabelPrefix(i, comboBox.Text);
                 }
 
-                result = UpdateDialogDataResult.Updated;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             // Lower reentrancy barrier
@@ -155,7 +155,15 @@ namespace Torvolio.CaltaRa.Model
 
 
         #region Event handling
-        private void OnDialogPageChanged(object sender, ChangedEventArgs e)
+        /// <summary>
+        /// A label row checked or cleared in the list changes the page.
+        /// </summary>
+        private void HookComponentEvents()
+        {
+            this.comboListViewControl.ItemChecked += new ItemCheckedEventHandler(OnDialogPageChanged);
+        }
+
+        private void OnDialogPageChanged(object sender, EventArgs e)
         {
             base.OnDialogPageChanged(sender, e);
         }

@@ -1,13 +1,10 @@
 using System;
 using System.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Interfaces;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Dialogs;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;
 using Torvolio.CySolid;

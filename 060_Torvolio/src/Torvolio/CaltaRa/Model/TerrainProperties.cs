@@ -6,7 +6,6 @@ using Torvolio.CaltaRa;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Controls;
-using Torvolio.CyCore.Objects;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;

@@ -55,7 +55,7 @@ namespace Torvolio.CaltaRa.Model
 		{
 			if (this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.Nothing;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			// The flag is set before the null check, so that branch must clear it itself.
 			this.updatingDialogData = true;
@@ -63,19 +63,19 @@ namespace Torvolio.CaltaRa.Model
 			if (tp == null)
 			{
 				this.updatingDialogData = false;
-				return UpdateDialogDataResult.NotSpecified;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
 			{	// Update the UI
 				this.numBaseHeight.Value = tp.BaseHeight;
-				result = UpdateDialogDataResult.UpdatedControlPanel;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{	// Update the data
 				// Writes the editor value back; the editor's configured range is -11000 to 9000.
 				tp.BaseHeight = this.numBaseHeight.Value;
-				result = UpdateDialogDataResult.UpdatedControlPanelData;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			this.updatingDialogData = false;
 			return result;

@@ -66,7 +66,7 @@ namespace Torvolio.CaltaRa.Model
 				if (this.currentContour != value)
 				{	// Redraw level outline contour
 					this.currentContour = value;
-					this.UpdateAllViews(ViewUpdateReason.GeometryRemoved);
+					this.UpdateAllViews(ViewUpdateReason.InvalidateView);
 					this.UpdateCursor();
 				}
 			}
@@ -116,10 +116,10 @@ namespace Torvolio.CaltaRa.Model
 			{	// Construction of gable foil has to be possible only if the gable contour
 				// is available.
 				resultingObject = this.outlineContours[this.currentContour];
-				return Result.SuccessFinished;
+				return Result.Done;
 			}
 			// Clicking outside every contour fails and does not finish the tool.
-			return Result.Failed;
+			return Result.Abort;
 		}
 
 

@@ -247,17 +247,17 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
                     // All four chains are inserted under a single undo entry, so one undo removes
                     // them together.
-                    document.DocUndoManager.OpenEntry(UndoManager.UndoType.CreateNewObjects, Strings.strMultiMeasure);
+                    document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, Strings.strMultiMeasure);
                     // The bool passed with each chain is true for left and top and false for right
                     // and bottom.
                     BMeasureMultiAEC instance1 = new BMeasureMultiAEC(document, templateList, mQuote1, true);
-                    document.Insert(instance1, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
+                    document.Insert(instance1, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
                     BMeasureMultiAEC instance2 = new BMeasureMultiAEC(document, templateList, mQuote2, false);
-                    document.Insert(instance2, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
+                    document.Insert(instance2, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
                     BMeasureMultiAEC instance3 = new BMeasureMultiAEC(document, templateList, mQuote3, false);
-                    document.Insert(instance3, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
+                    document.Insert(instance3, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
                     BMeasureMultiAEC instance4 = new BMeasureMultiAEC(document, templateList, mQuote4, true);
-                    document.Insert(instance4, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
+                    document.Insert(instance4, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
                     document.DocUndoManager.CloseEntry();
                 }
             }

@@ -326,7 +326,7 @@ namespace Torvolio.CaltaRa.Printing
 
 			AECManager.GetEnvironment(viewMan2D.ViewManDoc);
 
-			view2DControl.Document.DisableAllViewMans(ViewManEnableToggleFlags.Selection);
+			view2DControl.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
 			allObjs.Clear();
 
@@ -467,7 +467,7 @@ namespace Torvolio.CaltaRa.Printing
 		private void HandleKeyUp(object sender, KeyEventArgs e)
 		{
 			viewMap2D.ProcessDialogKey(e.KeyData);
-			viewMap2D.UpdateView(ViewUpdateReason.ViewManVisibility, viewMap);
+			viewMap2D.UpdateView(ViewUpdateReason.ViewSettings, viewMap);
 		}
 
 		/// <summary>

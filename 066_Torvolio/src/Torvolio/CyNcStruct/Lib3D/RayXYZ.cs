@@ -52,11 +52,12 @@ namespace Torvolio.CyNcStruct.Lib3D
 		}
 
 		/// <summary>
-		/// With twoPoints set, v2 is an end point; without it, v2 is used as the direction itself.
+		/// With withDir set, v2 is an end point (the direction runs from v1 to v2); without it, v2 is
+		/// used as the direction itself.
 		/// </summary>
-		public RayXYZ (bool twoPoints, Vector3 v1, Vector3 v2)
+		public RayXYZ (bool withDir, Vector3 v1, Vector3 v2)
 		{
-			if (twoPoints) {
+			if (withDir) {
 				Org = new Vector3 (v1);
 				Dir = v2 - v1;
 			} else {
@@ -67,9 +68,9 @@ namespace Torvolio.CyNcStruct.Lib3D
 			Tag = null;
 		}
 
-		public RayXYZ (bool twoPoints, Vector3 v1, Vector3 v2, object tag)
+		public RayXYZ (bool withDir, Vector3 v1, Vector3 v2, object tag)
 		{
-			if (twoPoints) {
+			if (withDir) {
 				Org = new Vector3 (v1);
 				Dir = v2 - v1;
 			} else {

@@ -104,7 +104,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
                 contour.Translate(translation);
                 // Only the area polygon is hoverable. Bar contours and edges compute closest
                 // points only.
-                V2DPolygon pol = new V2DPolygon(contour,_stdFillProps, _areaLineProps,V2DObjectBehaviorFlags.ComputeClosestPoint |V2DObjectBehaviorFlags.Hoverable);
+                V2DPolygon pol = new V2DPolygon(contour,_stdFillProps, _areaLineProps,V2DObjectBehaviorFlags.ComputeClosestPoint |V2DObjectBehaviorFlags.Selectable);
                 Add(pol, false);
                 foreach(Poly2 barContour in domainData.BarContours)
                 {
@@ -125,10 +125,10 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 
                 foreach(BarBase ba in domainData.Bars)
                 {
-                    // Each bar becomes a BarElem in viewDocument that is linked back to this
+                    // Each bar becomes a BarEditPlugin in viewDocument that is linked back to this
                     // control.
-                    var ot = new BarElem(viewDocument, ba);
-                    ot.View2DControl = this;
+                    var ot = new BarEditPlugin(viewDocument, ba);
+                    ot.EditorControl = this;
                     Insert(ot);
                 }
 
@@ -150,12 +150,12 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 
         private static LineProperties BuildAreaLinePropeties()
         {
-            return new LineProperties(LineStyle.Solid, 0.01f, Color.Black) { PenStyle = PenStyle.CutOff };
+            return new LineProperties(LineStyle.Solid, 0.01f, Color.Black) { PenStyle = PenStyle.Solid };
         }
 
         private static HatchFillProperties BuildAreaFillProperties()
         {
-            return new HatchFillProperties(FillStyle.Gradient, Color.White)
+            return new HatchFillProperties(FillStyle.LinearGradient, Color.White)
             {
                 LinearGradientMode = LinearGradientMode.ForwardDiagonal, 
                 BackColor = Color.PowderBlue

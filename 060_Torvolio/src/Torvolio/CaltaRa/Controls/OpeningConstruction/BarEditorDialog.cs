@@ -5,11 +5,9 @@ using System.ComponentModel;
 using System.Resources;
 using System.Drawing;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V3D;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
@@ -33,16 +31,14 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		#region Private class data
 
 		Construction construction;
-		readonly List<BarElement> barElements = new List<BarElement>(1);
+		readonly List<BarEditPlugin> barElements = new List<BarEditPlugin>(1);
 
 		#endregion Private class data
 
 		#region Constructor
 
 		public BarEditorDialog()
-			: base(DialogCreateFlags.StandardButtons
-				| DialogCreateFlags.Flat
-				| DialogCreateFlags.ModelessDialog)
+			: base(DialogCreateFlags.None)
 		{
 			InitializeComponent();
 
@@ -191,7 +187,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 			//
 			// Clip lines to the bounding box
 			//
-			lines = outline.CreateClippedLines(lines, discardOutward: true);
+			lines = outline.CreateClippedLines(lines, clipWhatsOutside: true);
 
 			//
 			// At this point, we should have a bounding box in outline, polygons in polys
@@ -233,7 +229,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 
 			// Selected elements may wrap bars that are no longer in the arrangement. Removing them
 			// is then harmless.
-			foreach (BarElement be in barElements)
+			foreach (BarEditPlugin be in barElements)
 			{
 				if (be != null && be.Bar != null)
 				{
@@ -444,13 +440,13 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		{
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.OK;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			BarArrangementData data = Data as BarArrangementData;
 			if (data == null)
 			{
-				return UpdateDialogDataResult.DataError;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
 			// Guard flag. Writing the numeric editors and the combo box below raises their change
@@ -466,7 +462,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					data.BarArrangement.DefaultProfile.Width = numProfileWidth.Value;
 					data.BarArrangement.DefaultProfile.Depth = numProfileDepth.Value;
 					data.BarArrangement.ComputeGeometry();
-					result = UpdateDialogDataResult.DataChanged;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 				else
 				{
@@ -484,7 +480,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					numRefHeight.Value = data.BarArrangement.RefHeight;
 					numWidth.Value = data.BarArrangement.AreaWidth;
 					numHeight.Value = data.BarArrangement.AreaHeight;
-					result = UpdateDialogDataResult.DialogChanged;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 
 				barElementControl.BarArrangement = data.BarArrangement;
@@ -514,7 +510,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 			barElements.Clear();
 			foreach (IBaseObject obj in sender.SelectedObjects)
 			{
-				if (obj is BarElement be)
+				if (obj is BarEditPlugin be)
 				{
 					barElements.Add(be);
 				}
@@ -892,7 +888,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		/// Static and shared by all instances. It is set on init and cleared on finish.
 		/// </summary>
 		internal static View2DControl editView = null;
-		internal static Type selectableObjType = typeof(BarElement);
+		internal static Type selectableObjType = typeof(BarEditPlugin);
 		internal static Type selectableObjType2 = typeof(BSymbol);
 
 		#endregion Design

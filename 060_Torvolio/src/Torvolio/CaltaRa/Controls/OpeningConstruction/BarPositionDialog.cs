@@ -46,7 +46,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		/// <summary>
 		/// Initializes a new instance of the <see cref="BarPositionDialog" /> class.
 		/// </summary>
-		public BarPositionDialog(bool horizontal) : base(DialogCreateFlags.AutoAdjustDialogSize)
+		public BarPositionDialog(bool horizontal) : base(DialogCreateFlags.None)
 		{
 			//
 			// Required for Windows Form Designer support
@@ -192,14 +192,14 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		{
 			// Re-entry guard: any update raised while writing the editor values is ignored.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 
 			// Data of another type reports NoChanges, unlike the re-entry case, which reports
 			// None.
 			BarArrangementData props = this.Data as BarArrangementData;
 			
 			if (props == null)
-				return UpdateDialogDataResult.NoChanges;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			this.updatingDialogData = true;
 			try
@@ -211,14 +211,14 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					// Geometry is recomputed right away so the arrangement reflects the new value
 					// before the dialog reports UpdatedData.
 					props.BarArrangement.ComputeGeometry();
-					return UpdateDialogDataResult.UpdatedData;
+					return UpdateDialogDataResult.DataValidated;
 				}
 				else
 				{
 					// From data
 					this.numValue.Value = 
 						props.BarArrangement.DefaultProfile.Width;
-					return UpdateDialogDataResult.UpdatedDialog;
+					return UpdateDialogDataResult.DialogUpdated;
 				}
 			}
 			finally
@@ -345,7 +345,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 			this.numValue.MaxValue = 1D;
 			this.numValue.Name = "numValue";
 			this.numValue.Value = 0.5D;
-			this.numValue.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numValue.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// lblValue
 			// 

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using Torvolio.CyCore.Base;
 using Torvolio.CaltaRa.Controls;
 using Torvolio.CaltaRa.Elements.OpeningConstruction;
 

@@ -1,7 +1,6 @@
 using System;
 using System.ComponentModel;
 using System.Windows.Forms;
-using Torvolio.CyCore.Base;
 using Torvolio.CaltaRa.Controls;
 using Torvolio.CaltaRa.Elements.OpeningConstruction;
 

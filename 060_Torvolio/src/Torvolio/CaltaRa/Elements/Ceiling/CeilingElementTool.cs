@@ -79,9 +79,9 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 		{
 			base.ToggleInputMode();
 
-			UpdateAllViews(ViewUpdateReason.INVALIDATE_ALL);
+			UpdateAllViews(ViewUpdateReason.InvalidateView);
 			UpdateCursor();
-			UpdateAllViews(ViewUpdateReason.INSERT_CURRENT);
+			UpdateAllViews(ViewUpdateReason.InvalidateView);
 		}
 
 		#region interface ITool
@@ -152,12 +152,12 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 
 			if (viewValid)
 			{
-				UpdateAllViews(ViewUpdateReason.TOGGLE_INPUT);
+				UpdateAllViews(ViewUpdateReason.ReplaceCursor);
 				UpdateCursor();
-				UpdateAllViews(ViewUpdateReason.TOGGLE_INPUT);
+				UpdateAllViews(ViewUpdateReason.ReplaceCursor);
 			}
 
-			return Result.CONTINUE;
+			return Result.GoOn;
 		}
 
 		/// <summary>
@@ -204,7 +204,7 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 		{
 			if (updateViews)
 			{
-				UpdateAllViews(ViewUpdateReason.INVALIDATE_ALL);
+				UpdateAllViews(ViewUpdateReason.InvalidateView);
 			}
 
 			currentPoint.z = foil.WorkingPlane.PlanePoint.z +
@@ -215,7 +215,7 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 
 			if (updateViews)
 			{
-				UpdateAllViews(ViewUpdateReason.INSERT_CURRENT);
+				UpdateAllViews(ViewUpdateReason.InvalidateView);
 			}
 		}
 
@@ -230,7 +230,7 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 		protected internal void UpdateToggleOffsets()
 		{
 			ResetToggleOffsets();
-			cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.NON_GEOMETRIC);
+			cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.AssignProperties);
 		}
 
 		/// <summary>

@@ -158,7 +158,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
                     foreach (ITexture texture in textures)
                     {
                         FileEmbeddingType embeddingType = 0;
-                        embeddingType = FileEmbeddingType.LinkFile;
+                        embeddingType = FileEmbeddingType.External;
                         FileChunk chunk4 = CygFile.CreateTextureChunk(texture, embeddingType);
                         if (chunk4 != null)
                         {
@@ -222,7 +222,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
             bool writeToMem = false;
 
             // decide wether to embed mesh in file
-            if (writer.MeshEmbeddingType == FileEmbeddingType.LinkFile)
+            if (writer.MeshEmbeddingType == FileEmbeddingType.External)
             {
                 try
                 {
@@ -233,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
                     writeToMem = true;
                 }
             }
-            else if (writer.MeshEmbeddingType == FileEmbeddingType.EmbedFile)
+            else if (writer.MeshEmbeddingType == FileEmbeddingType.Embed)
             {
                 writeToMem = true;
             }
@@ -242,7 +242,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
             // save object to memory
             if (writeToMem)
             {
-                ISceneNodeWriter cygNodeWriter = IOManager.IORegistry[CyFileType.Sweep].FindWriterByExtension("x.cyg") as ISceneNodeWriter;
+                ISceneNodeWriter cygNodeWriter = IOManager.IORegistry[CyFileType.Mesh].FindWriterByExtension("x.cyg") as ISceneNodeWriter;
                 if (cygNodeWriter != null)
                 {
                     MemoryStream stream = new MemoryStream();

@@ -3,7 +3,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using System.Runtime.Serialization;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.Commands;
 
 namespace Torvolio.CaltaRa.Elements.Grids
 {

@@ -45,7 +45,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 
 		private double[] elementDistanceY = new double[] { 0d, 0.02d };
 
-		private readonly HatchFillProperties elementFillProps = new HatchFillProperties(FillStyle.TransparentFill, Color.Transparent);
+		private readonly HatchFillProperties elementFillProps = new HatchFillProperties(FillStyle.Empty, Color.Transparent);
 
 		private readonly LineProperties elementLineProps = new LineProperties(0f, Color.Black);
 
@@ -679,7 +679,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 				Poly2Ex poly2Ex = new Poly2Ex();
 				foreach (Poly3 contour in item.Contours)
 				{
-					poly2Ex.AddContour(new Poly2(contour, AxisType.XYPlane));
+					poly2Ex.AddContour(new Poly2(contour, AxisType.XY));
 				}
 				list.Add(poly2Ex);
 			}
@@ -703,12 +703,12 @@ namespace Torvolio.CaltaRa.Elements.Grids
 				Poly2List poly2List2 = new Poly2List();
 				foreach (Poly3Ex current in transformedExContours)
 				{
-					poly2List2.Add(new Poly2(current[0], AxisType.XYPlane));
+					poly2List2.Add(new Poly2(current[0], AxisType.XY));
 				}
 				Poly2List poly2List3 = null;
 				foreach (Poly2 current2 in poly2List)
 				{
-					Poly2List poly2List4 = Poly2Clipper.Clip(Poly2Clipper.OperationType.And, new Poly2Ex(current2), poly2List2);
+					Poly2List poly2List4 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(current2), poly2List2);
 					if (poly2List4 != null && poly2List4.Count > 0)
 					{
 						if (poly2List3 == null)
@@ -815,7 +815,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 								}
 								Poly2 reversedOpening = new Poly2(opening);
 								reversedOpening.Winding = WindingRule.Reverse;
-								poly2List5 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Not, poly2Ex2, new Poly2List
+								poly2List5 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, poly2Ex2, new Poly2List
 								{
 									reversedOpening
 								});
@@ -946,22 +946,22 @@ namespace Torvolio.CaltaRa.Elements.Grids
 			double maxX = double.MinValue;
 			foreach (Poly3 current2 in poly3List)
 			{
-				double y = current2.GetPointMin(AxisType.YZPlane).y;
+				double y = current2.GetPointMin(AxisType.YZ).y;
 				if (minY > y)
 				{
 					minY = y;
 				}
-				double x = current2.GetPointMin(AxisType.XZPlane).x;
+				double x = current2.GetPointMin(AxisType.XZ).x;
 				if (minX > x)
 				{
 					minX = x;
 				}
-				double y2 = current2.GetPointMax(AxisType.YZPlane).y;
+				double y2 = current2.GetPointMax(AxisType.YZ).y;
 				if (maxY < y2)
 				{
 					maxY = y2;
 				}
-				double x2 = current2.GetPointMax(AxisType.XZPlane).x;
+				double x2 = current2.GetPointMax(AxisType.XZ).x;
 				if (maxX < x2)
 				{
 					maxX = x2;

@@ -1,7 +1,6 @@
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 
-using Torvolio.CyCore.Entities;
 using Torvolio.CyCore.Grids;
 
 using Torvolio.CyVisu.Public;

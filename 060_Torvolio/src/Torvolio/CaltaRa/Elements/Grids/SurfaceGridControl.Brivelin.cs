@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyCore;
+using Torvolio.CyCore.Grids;
 using Torvolio.CyMath;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Base;

@@ -492,13 +492,13 @@ namespace Torvolio.CaltaRa.Elements.InternalCladding
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if(updatingDialogData) {
-                return UpdateDialogDataResult.NoException;
+                return UpdateDialogDataResult.DataValidated;
             }
 
             BaseInternalCladdingProperties claddingProp = Data as BaseInternalCladdingProperties;
 
             if(claddingProp == null) {
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             updatingDialogData = true;
@@ -523,7 +523,7 @@ namespace Torvolio.CaltaRa.Elements.InternalCladding
                     m_cladHelper.AdjustLayout(claddingProp.Thickness);
                 }
 
-                result = UpdateDialogDataResult.DataApplied;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             updatingDialogData = false;
@@ -600,7 +600,7 @@ namespace Torvolio.CaltaRa.Elements.InternalCladding
             this.nedWidth.LabelWidth = 24;
             resources.ApplyResources(this.nedWidth, "edtWidth");
             this.nedWidth.Name = "edtWidth";
-            this.nedWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.NonNegative;
+            this.nedWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblWidth
             // 

@@ -8,7 +8,6 @@ using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Commands;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -249,11 +248,11 @@ namespace Torvolio.CaltaRa.Elements.Layer
 					{
 						if (base.BaseObjectType == typeof(BaseBearer))
 						{
-							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.PureColorFill;
+							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.Solid;
 						}
 						else if (base.BaseObjectType == typeof(BaseStripFoundation) || base.BaseObjectType == typeof(BaseFoundation))
 						{
-							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.PureColorFill;
+							((FillProperties)aECMaterial.FillStyle).FillStyle = FillStyle.Solid;
 						}
 
 						materials.Add(aECMaterial);
@@ -609,7 +608,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
 			if (configCategory != null)
 			{
 				CyConfigOption cyConfigOption = configCategory.Options["LayoutFile"];
-				if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.String && cyConfigOption.Value != null)
+				if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.SystemString && cyConfigOption.Value != null)
 				{
 					string path = (string)cyConfigOption.Value;
 					string text = null;

@@ -367,7 +367,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
                     }
 
                     for(int i = 0; i < writtenTextures.Count; i++) {
-                        layoutChunk = CygFile.CreateTextureChunk(writtenTextures[i], FileEmbeddingType.Reference);
+                        layoutChunk = CygFile.CreateTextureChunk(writtenTextures[i], FileEmbeddingType.External);
 
                         if(layoutChunk != null) {
                             layoutFile.Chunks.Add(layoutChunk);

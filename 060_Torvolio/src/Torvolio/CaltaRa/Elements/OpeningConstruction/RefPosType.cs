@@ -3,15 +3,7 @@ using Torvolio.PrilaZo;
 using System.Drawing.Design;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Data;
-using Torvolio.CyCore.Changes;
-using Torvolio.CyCore.TorvolioObjects;
-using Torvolio.CyCore.DocInterface;
-using Torvolio.CyCore.Document;
-using Torvolio.CyCore.GdiPlus;
-using Torvolio.CyCore.Undo;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Utility;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;

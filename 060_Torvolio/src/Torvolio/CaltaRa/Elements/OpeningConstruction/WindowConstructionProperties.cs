@@ -4,7 +4,6 @@ using System.IO;
 
 using Torvolio.Preview;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Undo;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.IO;

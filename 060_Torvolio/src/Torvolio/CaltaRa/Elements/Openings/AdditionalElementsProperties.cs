@@ -437,7 +437,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 
             // The top-view representation is made from the untranslated footprint and is locked
             // against edits.
-            ShutterRep = new V2DPolygon(new Poly2(poly, AxisType.XY), HatchFillProperties.DefaultHatch, LineProperties.Default, V2DObjectBehaviorFlags.Locked | V2DObjectBehaviorFlags.IgnoreBehaviors);
+            ShutterRep = new V2DPolygon(new Poly2(poly, AxisType.XY), HatchFillProperties.DefaultHatch, LineProperties.Default, V2DObjectBehaviorFlags.Visible);
 
             return solid;
         }

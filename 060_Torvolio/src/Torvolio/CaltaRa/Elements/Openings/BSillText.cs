@@ -7,7 +7,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Text;
-using Torvolio.CyCore.Interfaces;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements.Roof;
 

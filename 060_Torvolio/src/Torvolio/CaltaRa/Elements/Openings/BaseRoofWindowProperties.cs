@@ -9,7 +9,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Interfaces;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements.Roof;
 

@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.Serialization;
 using Torvolio.CyCore;
-using Torvolio.CyCore.DynList;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;

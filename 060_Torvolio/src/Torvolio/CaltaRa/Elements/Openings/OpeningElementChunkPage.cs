@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyCatalog;
 using Torvolio.CyCatalog.ChunkData;
-using Torvolio.CyCatalog.Resources;
 using Torvolio.CyCore;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Controls;

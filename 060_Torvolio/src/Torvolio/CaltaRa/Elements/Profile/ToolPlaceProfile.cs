@@ -33,7 +33,7 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 		Filled2DProperties filled2DProperties = ZenlaFen.BaseProps.FindBaseProperties(typeof(BasePoly), 0) as Filled2DProperties;
 		if (filled2DProperties == null)
 		{
-			filled2DProperties = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Polygon);
+			filled2DProperties = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Poly);
 		}
 		Profile2 profile = null;
 		if (!string.IsNullOrEmpty(fileName))
@@ -80,7 +80,7 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 			}
 			// The insert is wrapped in one undo entry, so a single undo removes the placed
 			// outline.
-			document.DocUndoManager.OpenEntry(UndoManager.UndoType.SingleCommand, undoText);
+			document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
 			if (currentViewMap.ViewMan.PrefersViewSpecific)
 			{
 				document.InsertExclusively(obj, currentViewMap);
@@ -98,6 +98,6 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 				document.EnableAllViewMans();
 			}
 		}
-		return Tool.Result.Success;
+		return Tool.Result.Done;
 	}
 }

@@ -3,7 +3,6 @@ namespace Torvolio.CaltaRa.Elements.Railing
   using System;
   using System.Runtime.Serialization;
   using Torvolio.CyCore;
-  using Torvolio.CyCore.Define;
   using Torvolio.CyMath;
   using Torvolio.CyVisu.Public;
   using Torvolio.PrilaZo.Serialization;

@@ -1,8 +1,6 @@
 using System;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CyCatalog.Elements.Loaders;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;

@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using Torvolio.CyCatalog.Elements.Loaders;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;

@@ -1,8 +1,6 @@
 using System;
 using System.Runtime.Serialization;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Private;
-using Torvolio.CyCore.Tools.Private;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyRoof;

@@ -1,11 +1,7 @@
 using System;
 using System.Drawing;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Private;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Tools.Private;
-using Torvolio.CyCore.UI;
-using Torvolio.CyCore.UI.Private;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;
@@ -182,7 +178,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 			// point is passed by ref and may be changed by csc, but the shown code does not use it
 			// afterwards.
-			DormerToolBase.csc(Tool, ref point);
+			DormerToolBase.SetSnapKoords(Tool, ref point);
 			ViewMap3D viewMap3D = viewMap as ViewMap3D;
 			if (viewMap3D != null)
 			{

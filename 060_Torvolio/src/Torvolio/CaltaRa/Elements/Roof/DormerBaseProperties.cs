@@ -2,7 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Range;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
@@ -69,7 +68,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			: base(baseObjectType, (int)typ)
 		{
 			base.DataVersion = 10;
-			base.preferedPageDialog = PageDialogType.Dialog;
+			base.preferedPageDialog = PageDialogType.ListDialog;
 			dormerType = typ;
 			localPos = new Vector2();
 			CreateDormerShape();
@@ -79,7 +78,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			: base(typeof(BaseDormer), (int)typ)
 		{
 			base.DataVersion = 10;
-			base.preferedPageDialog = PageDialogType.Dialog;
+			base.preferedPageDialog = PageDialogType.ListDialog;
 			dormerType = typ;
 			localPos = new Vector2(localPosition);
 			parentRoofSection = parentSection;

@@ -10,10 +10,6 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
-using Torvolio.CyCore.Shapes;
-using Torvolio.CyCore.Geometry;
-using Torvolio.CyCore.CompoundObjects;
 using Torvolio.CyCatalog;
 
 using Torvolio.CyVisu;

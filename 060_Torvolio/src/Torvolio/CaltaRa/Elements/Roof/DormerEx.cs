@@ -3,11 +3,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
     using Torvolio.CaltaRa.Elements.Layer;
     using Torvolio.CaltaRa.Elements.Wall;
     using Torvolio.CaltaRa.Model;
-    using Torvolio.CyCatalog.Modify;
     using Torvolio.CyCore;
-    using Torvolio.CyCore.AcadIf;
     using Torvolio.CyCore.Collections;
-    using Torvolio.CyCore.Csg3D;
     using Torvolio.CyCore.Cursors;
     using Torvolio.CyCore.Tools;
     using Torvolio.CyGUI.Base;
@@ -380,13 +377,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 point.CopyValuesFrom(d.SnapPointWC);
                                 break;
 
-                            case SnapData.SnapType.TargetLine:
+                            case SnapData.SnapType.DynamicReferenceLine:
                                 Trace.WriteLine(d.Type.ToString());
                                 break;
 
-                            case SnapData.SnapType.Angle:
-                                Trace.WriteLine(d.Type.ToString());
-                                break;
                         }
                     }
                 }
@@ -504,12 +498,12 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 {
                     // The background is redrawn before the cursor is updated, and the overlay
                     // after it, so the new preview is drawn over a fresh background.
-                    this.UpdateAllViews(ViewUpdateReason.eLayerBackground);
+                    this.UpdateAllViews(ViewUpdateReason.ClearCursor);
                     wpc.UpdateCursor();
-                    this.UpdateAllViews(ViewUpdateReason.eOverlay);
+                    this.UpdateAllViews(ViewUpdateReason.DrawCursor);
                 }
             }
-            return Result.Continue;
+            return Result.GoOn;
         }
 
         public override Tool.Result OnMouseDown(object sender, MouseEventArgs e, IViewMapGeo viewMap)
@@ -547,7 +541,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 if (bd != null)
                 {
                     Form parent = base.CurrentViewMap.View as Form;
-                    CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.DefaultsButton | DialogCreateFlags.OkButton | DialogCreateFlags.CancelButton);
+                    CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.DefaultButton);
                     if (DialogResult.OK == dialog.ShowDialog(parent, bd))
                     {
                         // View managers and clipping are switched off during insertion. The
@@ -595,14 +589,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     }
                     // Finish is returned once the dialog has been shown, whether it was confirmed
                     // or not. Continue is returned only when no dormer was built.
-                    return Result.Finish;
+                    return Result.Done;
                 }
-                return Result.Continue;
+                return Result.GoOn;
             }
             catch (Exception ex)
             {
                 Logging.Log(this, ex);
-                return Result.Error;
+                return Result.Abort;
             }
         }
 
@@ -719,7 +713,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
                     option = cc.Options["VariableValue"];
                     if (option == null) result = false;
-                    else variableValue = option.Value == null ? JampSillVariable.SupportHeight : (JampSillVariable)option.Value;
+                    else variableValue = option.Value == null ? JampSillVariable.SupportHeight_h : (JampSillVariable)option.Value;
 
                     // The category name is set before the call, so the template reads under
                     // "InfPurlin".

@@ -4,7 +4,6 @@ using System.Runtime.Serialization;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Data;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;

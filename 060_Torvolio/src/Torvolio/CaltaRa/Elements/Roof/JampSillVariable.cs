@@ -1,8 +1,6 @@
 using System.Drawing.Design;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Data;
-using Torvolio.CyCore.Document;
 using Torvolio.CyCore.UndoRedo;
 
 using Torvolio.CyMath;

@@ -10,7 +10,6 @@ using Torvolio.CyNcStruct.Solids;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Settings;
-using Torvolio.CyCore.Data;
 using Torvolio.CyCore;
 
 namespace Torvolio.CaltaRa.Elements.Roof

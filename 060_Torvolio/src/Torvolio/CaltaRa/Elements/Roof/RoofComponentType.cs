@@ -1,10 +1,5 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.Clone;
-using Torvolio.CyCore.Document;
-using Torvolio.CyCore.Data;
-using Torvolio.CyCore.Undo;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Utility;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;

@@ -117,9 +117,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
       base.ToggleInputMode();
       // The cursor update is bracketed by Start and End so all views are refreshed once, after the
       // change.
-      UpdateAllViews(ViewUpdateReason.Start);
+      UpdateAllViews(ViewUpdateReason.ClearCursor);
       UpdateCursor(Application.ActiveViewMap as IViewMapGeo);
-      UpdateAllViews(ViewUpdateReason.End);
+      UpdateAllViews(ViewUpdateReason.DrawCursor);
     }
 
     public override Vector3 ToggleOffset
@@ -212,7 +212,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
       // All XY modification flags are excluded, so these toggle offsets never move the element
       // within the XY plane. cursoringObject must be non-null.
       cursoringObject.AddToggleOffsets(toggleOffsets,
-        Modifications.All ^ Modifications.XY);
+        Modifications.All ^ Modifications.TranslateXY);
     }
 
     #endregion

@@ -163,7 +163,7 @@ public class RoofElementToolConstraint : ToolConstraint
 				roofElement.OnParentChanged();
 			}
 			currentElement?.ConstructSolidGeometry();
-			tool.UpdateAllViews(ViewUpdateReason.Drawing);
+			tool.UpdateAllViews(ViewUpdateReason.InvalidateView);
 		}
 		return result2;
 	}

@@ -1,4 +1,3 @@
-using Torvolio.CyCore.Material;
 
 namespace Torvolio.CaltaRa.Elements.Roof
 {

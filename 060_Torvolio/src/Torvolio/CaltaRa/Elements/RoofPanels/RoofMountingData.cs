@@ -223,7 +223,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             this.flags = defMountingFlags;
             this.mountingFlags = 0;
             this.customParams = null;
-            this.rotAngle = AngleUtil.rAngle90;
+            this.rotAngle = Util.PI_HALF;
             // WithProfiles is added on top of the default flags, so a new default instance builds
             // profiles. Instances read from config take their flags as given.
             int _flags = (int)this.flags;
@@ -1349,9 +1349,9 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             // The profile is first turned from the XY plane into the XZ plane so that it faces
             // along X, then a horizontal profile is turned a further quarter turn about Z. The
             // order matters because the offset was applied before these rotations.
-            _profil.Rotate(Vector3.zeroVector, Vector3.unitX, -AngleUtil.rAngle90);
+            _profil.Rotate(Vector3.zeroVector, Vector3.unitX, -Util.PI_HALF);
             if (!vertical) {
-                _profil.Rotate(Vector3.zeroVector, Vector3.unitZ, AngleUtil.rAngle90);
+                _profil.Rotate(Vector3.zeroVector, Vector3.unitZ, Util.PI_HALF);
             }
             // The base height starts at the panel's mid-plane, drops by the parent depth offset
             // and rises by the anchor height. Example: panelDepth 0.04, parentDepthOffset 0,
@@ -1583,7 +1583,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         /// <returns></returns>
         private static string ToAbsoluteProfilePath(string path)
         {
-            IORegister _reg = IOManager.IORegistry[CyFileType.Profile];
+            IORegister _reg = IOManager.IORegistry[AECManager.CustomProfileFileTypeID];
             if (_reg != null) {
                 return _reg.DefaultPaths.GetAbsolutePath(path);
             }
@@ -1605,7 +1605,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             // A path to a file that does not exist gives null, which callers treat as "keep the
             // previous value".
             if (File.Exists(path)) {
-                IORegister _reg = IOManager.IORegistry[CyFileType.Profile];
+                IORegister _reg = IOManager.IORegistry[AECManager.CustomProfileFileTypeID];
                 if (_reg != null) {
                     _path = _reg.DefaultPaths.GetRelativePath(path);
                     // A file outside the default folders cannot be made relative, so its full path

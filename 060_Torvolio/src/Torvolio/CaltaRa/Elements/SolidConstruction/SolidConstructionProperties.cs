@@ -53,7 +53,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
 		public SolidConstructionProperties(PrimitiveType primitiveType)
 			: base(typeof(BaseSolidConstruction), primitiveType)
 		{
-			preferedPageDialog = PageDialogType.Kind3;
+			preferedPageDialog = PageDialogType.ListDialog;
 
 			flags = SolidConstructionFlags.None;
 			contourLineProps = new Torvolio.CyGUI.Drawing.LineProperties();

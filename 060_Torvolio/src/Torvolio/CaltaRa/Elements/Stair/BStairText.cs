@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.Serialization;
-using Torvolio.CyCore.Base;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyCore;

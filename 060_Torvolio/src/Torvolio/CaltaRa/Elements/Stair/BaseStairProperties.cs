@@ -2,7 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CyCore.Base;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
@@ -119,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Stair
         {
             this.m_trans3DList = new CyMath.Collections.Transform3DList();
 
-            this.preferedPageDialog = PageDialogType.SinglePage;
+            this.preferedPageDialog = PageDialogType.ListDialog;
         }
 
         /// <summary>

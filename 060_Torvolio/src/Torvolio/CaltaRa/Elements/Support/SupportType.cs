@@ -1,7 +1,6 @@
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCatalog;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Public;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyNcStruct;

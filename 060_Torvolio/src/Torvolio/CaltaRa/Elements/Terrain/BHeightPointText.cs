@@ -4,17 +4,9 @@ using System.Text;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Text;
 using System.Windows.Forms;
-using Torvolio.CyCore.Base;
-using Torvolio.CyCore.Axis.Rules;
 using System.Runtime.Serialization;
-using Torvolio.CyCatalog.BaseIfc.CatalogEntries;
 using Torvolio.CyMath;
-using Torvolio.CyCore.Undo;
-using Torvolio.CyCore.Visitors;
-using Torvolio.CyCore.Attributes;
-using Torvolio.CyCatalog.DB;
 using Torvolio.PrilaZo;
-using Torvolio.CyCore.Ifc;
 using Torvolio.CyGUI.Base;
 
 namespace Torvolio.CaltaRa.Elements.Terrain

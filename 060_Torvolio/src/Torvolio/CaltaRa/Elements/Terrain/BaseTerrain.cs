@@ -150,13 +150,13 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       {
         switch (eventArgs.EventArgs.Reason)
         {
-          case DialogChangeReason.Mutation:
+          case DialogChangeReason.ApplyData:
             // Either new input parameters (i.e. new geometry) or transformation changed.
             ConstructSolidGeometry();
             visualizationObject = CreateVisualizationObject();
             break;
 
-          case DialogChangeReason.TransformationOnly:
+          case DialogChangeReason.TextureTransformed:
             // Transformation only for visualization changed.
             this.UpdateVisualizationObject();
             break;
@@ -189,7 +189,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
                             TerrainProps.LineProps,
                             HatchFillProperties.Empty,
                             V2DObjectBehaviorFlags.Movable |
-                            V2DObjectBehaviorFlags.FilledByDefault);
+                            V2DObjectBehaviorFlags.Default);
       }
       else
       {
@@ -252,7 +252,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
       args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
       IList addedPages = AddDialogPages(args);
-      args.PageDialog.DataEventHandling = (PageEventHandlingType.PreProcessData | PageEventHandlingType.PostProcessData);
+      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
       return addedPages;
     }
@@ -283,7 +283,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       {
         TextureTransform(node);
         UpdateVisualizationObject();
-        visualizationObject.RecalcTexcoords(TextureMode.Trilinear);
+        visualizationObject.RecalcTexcoords(TextureMode.Planar);
       }
       return node;
     }
@@ -378,7 +378,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
       try
       {
-        // lockUpdate stops UpdateCutout from calling back into ConstructSolidGeometry or Rebuild
+        // lockUpdate stops RebuildMaterialsAndSolids from calling back into ConstructSolidGeometry or Rebuild
         // while the elements are updated; the finally block releases it even if an update throws.
         lockUpdate = true;
 
@@ -389,7 +389,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
         foreach (BaseTerrainElement element in env.Terrain.TerrainElements)
         {
           if (element is ITerrainAreaAndVolumeProvider)
-            element.UpdateCutout();
+            element.RebuildMaterialsAndSolids();
         }
       }
       finally
@@ -916,7 +916,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
               extrudeHeightAboveGround = box.BoxHeight - DefaultOpeningExtrudeFaces;
 
             Solid eleSolid = new Solid();
-            elePoly.Winding = WindingRule.FillNonZero;
+            elePoly.Winding = WindingRule.CounterClockwise;
 
             eleSolid.Sweep(elePoly, new Vector3(0, 0, 1 + (Math.Abs(box.BoxMax.z - box.BoxMin.z)) * 2));
             double extrudeHeight = targaTerrainEle != null ? targaTerrainEle.Height + targaTerrainEle.HeightBelowGround : 0.05;
@@ -1209,7 +1209,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
         DoMutation();
 
         if(fireChangedEvent)
-          FireBaseObjectModifiedEvent(BaseObjectEventDescription.Unspecified, null);
+          FireBaseObjectModifiedEvent(BaseObjectEventDescription.None, null);
 
         Document.ViewManInsert(this, false);
       }

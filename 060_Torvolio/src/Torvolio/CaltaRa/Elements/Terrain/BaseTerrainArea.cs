@@ -97,11 +97,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		#region IAttributable Implementation
 		/// <summary>
 		/// Only rotation is accepted as a modification, and any flag combination that includes
-		/// ROTATE passes.
+		/// Rotate passes.
 		/// </summary>
 		public override bool IsMutableBy(Modifications modification)
 		{
-			return modification.HasFlag(Modifications.ROTATE);
+			return modification.HasFlag(Modifications.Rotate);
 		} 
 		#endregion
 
@@ -118,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public virtual SnapOptions SnapOptions
 		{
-			get { return SnapOptions.NONE; }
+			get { return SnapOptions.None; }
 		}
 
 		public Vector3List RestrictedDirs

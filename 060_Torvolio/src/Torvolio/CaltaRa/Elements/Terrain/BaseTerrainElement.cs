@@ -61,7 +61,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		/// </summary>
 		public override bool IsMutableBy(Modifications modification)
 		{
-			if(modification.AnyFlagsSet((Modifications.RESHAPABLE | Modifications.RESHAPABLE_3D)))
+			if(FlagSet.AnyFlagsSet(modification, Modifications.Stretch | Modifications.MoveVertex))
 				return false;
 			return true;
 		}
@@ -269,7 +269,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			get
 			{
-				return AllowedReshapeViews.VIEWS_25D;
+				return AllowedReshapeViews.TopView;
 			}
 			set
 			{
@@ -412,7 +412,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public virtual SnapOptions SnapOptions
 		{
-			get { return SnapOptions.NONE; }
+			get { return SnapOptions.None; }
 		}
 
 		public Vector3List RestrictedDirs
@@ -466,7 +466,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				// A missing border is taken from the bed's type defaults. If none exist, a default
 				// is created and registered in the type list so later elements reuse it.
-				BasePropertiesCollList typeProps = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(TerrainElementBed), (int)GDEType.Terrain);
+				BasePropertiesCollList typeProps = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(TerrainElementBed), 0);
 				TerrainBorderProperties borderProp = typeProps.GetTypedObject(typeof(TerrainBorderProperties)) as TerrainBorderProperties;
 				if (borderProp != null)
 				{
@@ -474,7 +474,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				}
 				else
 				{
-					borderProp = new TerrainBorderProperties(GetType(), (int)GDEType.Terrain);
+					borderProp = new TerrainBorderProperties(GetType(), 0);
 					typeProps.Add(borderProp);
 					Properties.Add(new TerrainBorderProperties(borderProp));
 				}

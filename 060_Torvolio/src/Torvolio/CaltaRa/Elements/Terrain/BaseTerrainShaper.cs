@@ -80,7 +80,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     {
       // Any rotation or mirror flag makes the shaper immutable for the whole request, even if a
       // move is also requested.
-      if (FlagSet.AnyFlagsSet(modification, TheModificationsRotsAndMirrors))
+      if (FlagSet.AnyFlagsSet(modification, Modifications.Rotate | Modifications.RotateInViewPlane | Modifications.Mirror | Modifications.MirrowX | Modifications.MirrowY))
         return false;
       // Allow both moving and scaling.
       return true;

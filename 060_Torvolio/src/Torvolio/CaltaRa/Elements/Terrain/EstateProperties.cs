@@ -2,6 +2,7 @@ using System;
 using System.Runtime.Serialization;
 
 using Torvolio.CaltaRa.Materials; // for "AECMaterial"
+using Torvolio.CyCore.Collections;
 using Torvolio.CyCore; // for "Document", "VisuMaterial"usw.
 using Torvolio.CyGUI.Base; // for "IDisplayNames", "ICyDialogPageProvider", "ICyDialogDefaultsProvider", ...
 using Torvolio.CyGUI.Drawing; // for "LineProperties", "FillProperties".
@@ -364,7 +365,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 
 				// The scene is rebuilt only on a data transfer; other changes just update the
 				// preview element.
-				if ( eventArgs.Reason == DialogChangeReason.DataTransfer )
+				if ( eventArgs.Reason == DialogChangeReason.VisualParamChanged )
 				{
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject(previewObj.GetVisualizationObject());

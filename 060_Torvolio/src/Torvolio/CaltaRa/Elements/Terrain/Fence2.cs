@@ -105,7 +105,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				Properties.Add(obj);
 			}
 			BaseFenceProperties fenceProps = FenceProps;
-			SceneNode terrainObject = AECManager.GetEnvironment(Document).Terrain.TerrainObject.VisuObject as SceneNode;
+			SceneNode terrainObject = AECManager.GetEnvironment(Document).Terrain.TerrainObject.GetVisualizationObject() as SceneNode;
 			if (!changeSegments)
 			{
 				changeSegments = fenceProps.Segments.Count == 0;
@@ -124,7 +124,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 					// lost.
 					if (Math.Abs(push) > 0.00001 || Math.Abs(prevDistToLvl) > 0.00001)
 					{
-						if (fenceProps.PlaneType == PathPlaneType.WallAxis)
+						if (fenceProps.PlaneType == PathPlaneType.Horizontal)
 						{
 							MoveSegments(new Vector3(0.0, 0.0, push), changeHeight: false);
 						}
@@ -159,7 +159,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				for (int i = 0; i < fenceProps.Path.Count; i++)
 				{
 					Line3 line;
-					if (fenceProps.PlaneType == PathPlaneType.WallAxis)
+					if (fenceProps.PlaneType == PathPlaneType.Horizontal)
 					{
 						// On the wall axis the whole path is flattened to the working plane plus
 						// DistanceToLevel, so every point gets the same z.
@@ -206,7 +206,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						if (!fenceProps.UserChanged && !reconstructing)
 						{
 							Poly3 poly;
-							if (fenceProps.PlaneType != PathPlaneType.WallAxis)
+							if (fenceProps.PlaneType != PathPlaneType.Horizontal)
 							{
 								poly = CyCore.ViewMap3D.CreateSegments(null, line, Document, fenceProps.RealSegmentLength, null, true, ignoreList, true, false, true);
 								foreach (Vector3 point in poly.Points)
@@ -270,7 +270,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				cornerPoly.Points.Add(new Vector2(fenceProps.Path[1].p2));
 				cornerPoly.Closed = true;
 				Vector2 midPoint = new Vector2(fenceProps.Path[0].CreateCollinearPoint(fenceProps.Path[0].Length / 2.0));
-				Vector2 direction = new Vector2(fenceProps.Path[0].GetDirection(removeZComponent: true));
+				Vector2 direction = new Vector2(fenceProps.Path[0].GetDirection()).Normalized();
 				new Vector3(midPoint.AddedToPoint(seg.Pole.Size.y / 2.0 + seg.Pole.BaseSize.z, direction.Perpendiculared()));
 				Vector2 rightPoint = midPoint.AddedToPoint(seg.Pole.Size.y / 2.0 + seg.Pole.BaseSize.z, direction.PerpendicularedRight());
 				bool isPointInside = cornerPoly.IsPointInside(rightPoint);
@@ -307,7 +307,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				Handrail handrail = fenceProps.DefaultSegment.Handrail;
 				Poly2 profile = handrail.Profile.GetPoly2();
-				profile.Winding = CyMath.Util.WindingRule.Opposite;
+				profile.Revert();
 				profile.Rotate(profile.GetCenter(), Math.PI);
 				Solid handrailSolid = new Solid();
 				Poly3 railPoints = new Poly3();
@@ -401,7 +401,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			outline.Points.Add(new Vector3(length, 0.0, line.p2.z + verticalTranslation + fillingHeight));
 			outline.Points.Add(new Vector3(length, 0.0, line.p2.z + verticalTranslation));
 			outline.Points.Add(new Vector3(0.0, 0.0, line.p1.z + verticalTranslation));
-			_ = line.GetDirection().Normalized().RotateZ(Math.PI / 2.0);
+			line.GetDirection().Normalized().RotateZ(Math.PI / 2.0);
 			outline.Closed = true;
 			solid.Sweep(outline, new Vector3(0.0, fencefilling.Depth, 0.0), 5, 5, 5);
 			Vector3 newLocation = edge.CreateCollinearPoint(fencefilling.GetTranslation(CyMath.Util.AxisType.X) + deltaLength);
@@ -442,7 +442,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				// The last segment's filling is narrowed by the pole width because the closing
 				// pole sits inside the segment.
 				Vector3 fastenerFillingSize = new Vector3(segment.IsLastSegment ? (segment.Width - segment.Pole.Width) : segment.Width, fencefilling.Depth, fencefilling.FillingHeight);
-				obj.AddRange(CreateFilledFrame(fastenerLine, segment, fastenerFillingSize, point, fencefilling.GetFastenerSolid(edge, deltaLength, segment.Pole.BaseOffset, buildAll: true, include3D: false), createVerticalBars: true));
+				obj.AddRange(CreateFilledFrame(fastenerLine, segment, fastenerFillingSize, point, fencefilling.GetFastenerSolid(edge, deltaLength, segment.Pole.BaseOffset, true, false), createVerticalBars: true));
 			}
 			return obj;
 		}
@@ -516,7 +516,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 					double push = props.Distance - distance;
 					// The push sign follows the winding, so a positive distance moves the edges to
 					// the same side for both orientations.
-					poly.MoveEdgesParallel((poly.Winding == CyMath.Util.WindingRule.ClockwiseOrNegative) ? (0.0 - push) : push);
+					poly.MoveEdgesParallel((poly.Winding == CyMath.Util.WindingRule.Clockwise) ? (0.0 - push) : push);
 					props.Path.Clear();
 					props.Path.AddRange(poly.GetEdges());
 					reconstructing = true;
@@ -575,7 +575,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				if (fenceProps.UseSegmentObject3D)
 				{
 					visualizationObject.Selectable = true;
-					ISceneNode node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetAbsolutePath(fenceProps.ObjFile));
+					ISceneNode node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(fenceProps.ObjFile));
 					node.Selectable = true;
 					node.HardCenterObject();
 					double heightWithoutHandrail = fenceProps.Height - (fenceProps.WithHandrail ? fenceProps.DefaultSegment.Handrail.Height : 0.0);
@@ -585,9 +585,9 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						Poly3 refPoly = fenceProps.SegmentedPath[i];
 						for (int j = 0; j < refPoly.Points.Count - 1; j++)
 						{
-							ISceneNode nodeClone = node.Clone();
+							ISceneNode nodeClone = (ISceneNode)node.Clone();
 							Vector3 startPoint = refPoly.Points[j];
-							Line2 direction = new Line2(startPoint, refPoly.Points[j + 1]);
+							Line2 direction = new Line2(new Vector2(startPoint), new Vector2(refPoly.Points[j + 1]));
 							double angle = direction.Angle;
 							direction.Rotate(direction.p1, angle);
 							Vector3 worldExtends = nodeClone.GetWorldExtends();
@@ -758,7 +758,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				}
 				if (child.SolidMaterialIndex >= 0 && child.SolidMaterialIndex < visualizationMaterials.Count)
 				{
-					child.Material.CopyFrom(visualizationMaterials[child.SolidMaterialIndex]);
+					child.Material.CopyFrom(visualizationMaterials[child.SolidMaterialIndex], false);
 				}
 				if (texTransformList != null && child.SolidMaterialIndex >= 0 && child.SolidMaterialIndex < texTransformList.Count)
 				{
@@ -857,10 +857,10 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			base.Insert2DRep(viewMan);
 
 			BaseFenceProperties fenceProps = FenceProps;
-			viewMan.InsertPoly3(this, fenceProps.InputPoly, fenceProps.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.BehaviorFlags7);
+			viewMan.InsertPoly3(this, fenceProps.InputPoly, fenceProps.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.Default);
 			if (!fenceProps.WithHandrail && FenceProps.UseSegmentObject3D)
 			{
-				V2DMeshObject mesh = new V2DMeshObject(GetVisualizationObject(), visualizationObject.GetWorldPosition(), viewMan.Transform.Inverse(), fenceProps.LineProps, V2DObjectBehaviorFlags.BehaviorFlags7, viewMan.RepresentationFlags);
+				V2DMeshObject mesh = new V2DMeshObject(GetVisualizationObject(), visualizationObject.GetWorldPosition(), viewMan.Transform.Inverse(), fenceProps.LineProps, V2DObjectBehaviorFlags.Default, viewMan.RepresentationFlags);
 				viewMan.InsertV2DObject(this, mesh);
 			}
 		}
@@ -937,9 +937,9 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				((RailingSegment)FenceProps.CurrentSegment).Width = FenceProps.CurrentSegment.SegmentLine.Length;
 				// The 2D representation is removed before the rebuild and inserted again
 				// afterwards, so it follows the new geometry.
-				Document.ViewManRemove(this);
+				Document.ViewManRemove(this, false);
 				ConstructSolidGeometry();
-				Document.ViewManInsert(this);
+				Document.ViewManInsert(this, false);
 			}
 		}
 
@@ -1002,23 +1002,19 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public bool IsModifiableBy(ReshapeModifications modification)
 		{
-			return FlagSet.AnyFlagsSet(modification, ReshapeModifications.AddRemovePoints | ReshapeModifications.MovePoints);
+			return FlagSet.AnyFlagsSet(modification, ReshapeModifications.Resize | ReshapeModifications.Move);
 		}
 
 		public bool AlwaysReshape3D => false;
 
 		/// <summary>
-		/// Fence members cannot be moved, copied, rotated or mirrored on their own.
+		/// The fence takes the modifications its base allows (single fence members are not
+		/// modified on their own).
 		/// </summary>
 		public override bool IsMutableBy(Modifications modification)
 		{
 			switch (modification)
 			{
-			case Modifications.MemberMovement:
-			case Modifications.MemberCopy:
-			case Modifications.MemberRotation:
-			case Modifications.MirrorMember:
-				return false;
 			default:
 				return base.IsMutableBy(modification);
 			}
@@ -1071,7 +1067,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public bool IsReshapeableNumeric => false;
 
-		public AllowedReshapeViews AllowedViews => AllowedReshapeViews.Top;
+		public AllowedReshapeViews AllowedViews => AllowedReshapeViews.TopView;
 
 		public bool ResizeAtOnce => false;
 	}

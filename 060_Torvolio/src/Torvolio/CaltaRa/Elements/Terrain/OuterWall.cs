@@ -18,7 +18,6 @@ using Torvolio.CyCore.V2D;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Hatchures;
 using System.Runtime.Serialization;
-using Torvolio.CyCore.Model2D;
 using Torvolio.CaltaRa.Elements.PathConstruction;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
@@ -89,7 +88,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		/// </summary>
 		public override void ConstructSolidGeometry()
 		{
-			DisposeVisualizationObject();
+			DisposeVisualizationObject(false);
 			ClearSolidGeometry();
 
 			solidFacePolys.Clear();
@@ -119,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				props.SegmentedPath.Clear();
 			}
 
-			SceneNode surfaceSceneNode = AECManager.GetEnvironment(Document).Terrain.TerrainObject?.VisuObject as SceneNode;
+			SceneNode surfaceSceneNode = AECManager.GetEnvironment(Document).Terrain.TerrainObject?.GetVisualizationObject() as SceneNode;
 			Solid pathSolidIntersect3D = null;
 			Poly2 pathPolyIntersect = null;
 			SolidCollList topSolids = new SolidCollList();
@@ -523,7 +522,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				SolidCollList allSolids = new SolidCollList(solids);
 			}
 
-			DisposeVisualizationObject();
+			DisposeVisualizationObject(false);
 		}
 
 		#region Transformation
@@ -677,7 +676,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				foreach (BaseList<PathSegment> segmentList in props.Segments)
 					foreach (PathSegment segment in segmentList)
-						viewMan.InsertPoly2(this, segment.TopViewPoly, new LineProperties(), props.BaseMaterial.FillStyle, V2DObjectBehaviorFlags.RenderLayerHatchLines);
+						viewMan.InsertPoly2(this, segment.TopViewPoly, new LineProperties(), props.BaseMaterial.FillStyle, V2DObjectBehaviorFlags.Default);
 
 				Poly3 outerPath = new Poly3();
 
@@ -691,7 +690,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 					outerPath.Points.Add(new Vector3(props.Path[props.Path.Count - 1].p2));
 				}
 
-				viewMan.InsertPoly3(this, outerPath, props.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.RenderLayerHatchLines);
+				viewMan.InsertPoly3(this, outerPath, props.LineProps, HatchFillProperties.Empty, V2DObjectBehaviorFlags.Default);
 			}
 		}
 
@@ -750,9 +749,9 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				// GetVisualizationObject.
 				OuterWallSegment seg = OuterWallProps.FindSegment(value.Parent.GUID) as OuterWallSegment;
 
-				for (int i = 0; i < VisuObject.ChildCount; i++)
+				for (int i = 0; i < GetVisualizationObject().ChildCount; i++)
 				{
-					ISceneNode group = VisuObject.GetChild(i);
+					ISceneNode group = GetVisualizationObject().GetChild(i);
 
 					if (seg != null &&
 						group != null &&
@@ -772,9 +771,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			switch (modification)
 			{
-				case ReshapeModifications.MovePoint:
-				case ReshapeModifications.InsertPoint:
-				case ReshapeModifications.DeletePoint:
+				case ReshapeModifications.Move:
+				case ReshapeModifications.Resize:
 					return true;
 				default:
 					return false;

@@ -54,7 +54,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     /// </summary>
     /// <param name="b">Properties to use for creation.</param>
     internal TerrainElementBed(TerrainElementBedProperties b)
-      : base(null)
+      : base((Document)null)
     {
       // With a null document, SetName is not called, since it queries Document.
       objectProps.Add(b); // For correct display (e.g. dialog preview).
@@ -121,7 +121,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         Poly3 closed_poly = new Poly3(poly);
         closed_poly.Closed = true;
         viewMan.InsertPoly3(this, closed_poly, Props.LineProps, Props.FillProps,
-          V2DObjectBehaviorFlags.Boundaries | V2DObjectBehaviorFlags.FillObjects | V2DObjectBehaviorFlags.Contour);
+          V2DObjectBehaviorFlags.Default);
       }
       else // Like aec objects!
         base.Insert2DRep(viewMan);
@@ -164,12 +164,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       switch (eventArgs.EventArgs.Reason)
       {
         // Material-only changes refresh the visualization without rebuilding geometry.
-        case DialogChangeReason.ApplyMaterialDeltas:
+        case DialogChangeReason.MaterialChanged:
           {
             UpdateVisualizationObject();
             break;
           }
-        case DialogChangeReason.ApplyProperties:
+        case DialogChangeReason.ApplyData:
           ConstructSolidGeometry();
           visualizationObject = CreateVisualizationObject();
           break;
@@ -201,7 +201,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
       IList pages = AddDialogPages(args);
       // We need geo change events to update effects...
-      args.PageDialog.DataEventHandling = PageEventHandlingType.GeoChanges | PageEventHandlingType.PropsChanges;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
       return pages;
     }
 
@@ -243,7 +243,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       Poly3 p3 = p.Poly;
       // Clockwise input is reversed on a clone, so the properties keep their original winding and
       // the stored poly is never clockwise.
-      if (p3.Winding == CyMath.Geo2D.Poly2.CurveWinding.Clockwise)
+      if (p3.Winding == CyMath.Util.WindingRule.Clockwise)
       {
         p3 = (Poly3)p3.Clone();
         p3.Revert();

@@ -386,7 +386,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
                 // The scene is redrawn only for data changes; other reasons update the preview
                 // element without refreshing the window.
-                if (eventArgs.Reason == DialogChangeReason.Data)
+                if (eventArgs.Reason == DialogChangeReason.VisualParamChanged)
                 {
                     preview.Scene.ClearScene();
                     preview.Scene.AddObject(previewObject.GetVisualizationObject());

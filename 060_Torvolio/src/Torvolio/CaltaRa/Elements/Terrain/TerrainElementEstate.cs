@@ -22,9 +22,7 @@ using Torvolio.Preview; // for "TorvolioPreview"
 using System.Linq;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.V2D.Hatchures;
 using Torvolio.CyPlugIn;
-using Torvolio.CyPlugIn.Interfaces;
 using Torvolio.CySolid;
 
 namespace Torvolio.CaltaRa.Elements.Terrain
@@ -178,10 +176,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			// overrides and so leave the outline unchanged.
 			switch ( modification )
 			{
-				case Modifications.Fill:
+				case Modifications.AssignProperties:
 				case Modifications.Delete:
-				case Modifications.GetProperties:
-				case Modifications.ExportFromDwg:
 					return true;
 			}
 			return false;
@@ -213,7 +209,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				// raw control polygon.
 				var poly = new Poly2(Props.IsSpline ? splineContour : contour, AxisType.None);
 				viewMan.InsertPoly2(this, poly, Props.LineProps, Props.FillProps,
-									V2DObjectBehaviorFlags.Contours);
+									V2DObjectBehaviorFlags.Default);
 			}
 			else
 				base.Insert2DRep(viewMan);
@@ -256,8 +252,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 			// Pages are told to report value and list-selection changes, so the preview follows
 			// edits as they are made.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.ValueChanged |
-				PageEventHandlingType.ListSelectionChanged;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return pageList;
 		}

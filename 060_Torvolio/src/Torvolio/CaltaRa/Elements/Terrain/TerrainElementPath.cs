@@ -50,7 +50,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// because SetName searches the document.
         /// </summary>
         internal TerrainElementPath(TerrainElementPathProperties props)
-            : base(null)
+            : base((Document)null)
         {
             objectProps.Add(props);
             props.Materials.InstantiateVisuMaterials(false);
@@ -120,12 +120,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.LineVisibility:
+                case DialogChangeReason.VisualParamChanged:
                     UpdateVisualizationObject();
                     break;
                 // For dialog data changes the outline is rebuilt but not transformed, unlike the
                 // branch for null event data.
-                case DialogChangeReason.Data:
+                case DialogChangeReason.ApplyData:
                     {
                         ConstructSolidGeometry();
                         visualizationObject = CreateVisualizationObject();
@@ -151,7 +151,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 // with the bed's line and fill styles; other views use the base representation.
                 Poly2 p2 = new Poly2(polygon, AxisType.ZAxis);
                 p2.Closed = true;
-                viewMan.InsertPoly2(this, p2, Props.LineProps, Props.FillProps, V2DObjectBehaviorFlags.V2DEditable | V2DObjectBehaviorFlags.SectionEditable | V2DObjectBehaviorFlags.SocketEditable);
+                viewMan.InsertPoly2(this, p2, Props.LineProps, Props.FillProps, V2DObjectBehaviorFlags.Default);
             }
             else
             {
@@ -210,7 +210,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             IList pageList = AddDialogPages(args);
             // Dialog edits are applied immediately as they change, which drives the switch in
             // OnAppliedData.
-            args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.ApplyOnChange | Torvolio.CyGUI.Base.PageEventHandlingType.AlertOnChange;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
             return pageList;
         }
 
@@ -361,7 +361,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                     // reshape data do not reach the properties.
                     props.Poly = new Poly3(reshapedPoly);
                     ConstructSolidGeometry();
-                    Model.BEnvironment env = CyAEC.AECManager.GetEnvironment(this.objectDocument);
+                    Model.BEnvironment env = AECManager.GetEnvironment(this.objectDocument);
                     if (env != null)
                     {
                         // The surrounding terrain is rebuilt because it depends on where the path

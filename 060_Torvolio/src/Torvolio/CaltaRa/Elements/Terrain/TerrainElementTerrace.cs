@@ -50,7 +50,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 			SetName();
 		}
 		internal TerrainElementTerrace(TerrainElementTerraceProperties properties)
-			: base(null)
+			: base((Document)null)
 		{
 			// only used by Preview dialogs -> discard all unused initialization work
 			this.objectProps.Add(properties);
@@ -108,7 +108,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 			{
 				Poly2 poly = new Poly2(polyPoint, AxisType.XY);
 				poly.Closed = true;
-				viewMan.InsertPoly2(this, poly, this.Props.LineProps, this.Props.FillProps, V2DObjectBehaviorFlags.TopView | V2DObjectBehaviorFlags.IsVariable | V2DObjectBehaviorFlags.AccMainLine);
+				viewMan.InsertPoly2(this, poly, this.Props.LineProps, this.Props.FillProps, V2DObjectBehaviorFlags.Default);
 			}
 			else
 			{
@@ -154,7 +154,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 			args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
 
 			System.Collections.IList pages = AddDialogPages(args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.PropChanged | PageEventHandlingType.PropUserDataChanged;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return pages;
 		}
@@ -194,7 +194,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 			Poly3 newPoly = props.Poly;
 			// Clockwise outlines are turned counter-clockwise on a clone, so the stored property
 			// polygon keeps its original order.
-			if(newPoly.Winding == Winding.CW)
+			if(newPoly.Winding == Util.WindingRule.CW)
 			{
 				newPoly = (Poly3)newPoly.Clone();
 				newPoly.Revert();

@@ -17,12 +17,7 @@ using Torvolio.CyMath.Geo2D;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Constraints;
 using Torvolio.CyCore.Export;
-using Torvolio.CyCore.Export.Properties;
-using Torvolio.CyCore.Layers;
-using Torvolio.CyCore.Groups;
-using Torvolio.CyCore.Enums;
 using Torvolio.CyCore.V2D;
 
 using Torvolio.CyGUI;
@@ -353,7 +348,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 					((BaseObject)previewObject).ApplyDataToObject(this, eventArgs);
 				}
 
-				if (eventArgs.Reason == DialogChangeReason.ValueApplied) {
+				if (eventArgs.Reason == DialogChangeReason.VisualParamChanged) {
 					preview.Scene.ClearScene();
 					preview.Scene.AddObject(previewObject.GetVisualizationObject());
 					preview.ShowAll();

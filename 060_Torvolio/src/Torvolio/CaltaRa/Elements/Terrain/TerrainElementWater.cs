@@ -20,12 +20,7 @@ using Torvolio.CyMath.Geo3D;
 using static Torvolio.CyMath.Util;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Groups;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Constraints;
-using Torvolio.CyCore.Layers;
-using Torvolio.CyCore.Properties;
-using Torvolio.CyCore.Enums;
 using Torvolio.CyCore.V2D;
 
 using Torvolio.CyGUI;
@@ -77,7 +72,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 		/// Internal construction has no document and uses the given properties directly, not a
 		/// clone.
 		/// </summary>
-		internal			TerrainElementWater(TerrainElementWaterProperties wProps) : base(null) {
+		internal			TerrainElementWater(TerrainElementWaterProperties wProps) : base((Document)null) {
 
 			// build data object chain
 			this.objectProps.Add(wProps);
@@ -123,12 +118,10 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			if (viewMan is ViewManTopView) {
 				// Plan view draws the current outline as a closed, filled polygon projected to z =
 				// 0.
-				Poly2  poly2      = new Poly2(elementPolygon, AxisType.z);
+				Poly2  poly2      = new Poly2(elementPolygon, AxisType.Z);
 				poly2.Closed      = true;
 				viewMan.InsertPoly2(this, poly2, Props.LineProps, Props.FillProps,
-					V2DObjectBehaviorFlags.ProjectOnZero |
-					V2DObjectBehaviorFlags.HatchHorizontalFaces |
-					V2DObjectBehaviorFlags.DrawHorizontalFaces);
+					V2DObjectBehaviorFlags.Default);
 			}
 			else {
 				base.Insert2DRep(viewMan);
@@ -163,11 +156,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 				this.visualizationObject = CreateVisualizationObject();
 				return;
 			}
-			else if (eventArgs.EventArgs.Reason == DialogChangeReason.ValueChanged) {
+			else if (eventArgs.EventArgs.Reason == DialogChangeReason.VisualParamChanged) {
 				this.UpdateVisualizationObject();
 				return;
 			}
-			else if (eventArgs.EventArgs.Reason == DialogChangeReason.ValueApplied) {
+			else if (eventArgs.EventArgs.Reason == DialogChangeReason.ApplyData) {
 				ConstructSolidGeometry();
 				this.visualizationObject = CreateVisualizationObject();
 			}
@@ -188,7 +181,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 			args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
 			IList	addedPages = AddDialogPages(args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Background | PageEventHandlingType.RefreshLenient;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 			return(addedPages);
 		}
 
@@ -234,7 +227,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			// clone, so the user's properties polygon is left untouched.
 			if (Props.Style == Style.Lake) {
 				Poly3		poly = wProps.Poly;
-				if (poly.Winding == Winding.CLW) {
+				if (poly.Winding == Util.WindingRule.CW) {
 					poly = (Poly3) poly.Clone();
 					poly.Revert();
 				}
@@ -305,7 +298,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			get  {
 				TerrainElementWaterProperties	tup	= Props;
 				// The outline is flattened to z = 0 through a 2D projection.
-				if (tup != null) return new Poly3(new Poly2(tup.Poly, AxisType.z));
+				if (tup != null) return new Poly3(new Poly2(tup.Poly, AxisType.Z));
 				return null;
 			}
 		}

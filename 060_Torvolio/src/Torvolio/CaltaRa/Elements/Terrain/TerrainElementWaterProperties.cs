@@ -11,10 +11,6 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Geo2D;
-using Torvolio.CyCore.Geo3D;
-using Torvolio.CyCore.Raydata;
-using Torvolio.CyCore.Raydata.Adapter;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI;
@@ -349,7 +345,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 				// Other change reasons only push data into the preview element without rebuilding
 				// the scene.
-				if( eventArgs.Reason == DialogChangeReason.DataApplied)
+				if( eventArgs.Reason == DialogChangeReason.VisualParamChanged)
 				{
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject( previewObj.GetVisualizationObject());

@@ -9,7 +9,6 @@ using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyCore.Geo2D;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
@@ -52,7 +51,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			ConstructSolidGeometry();
 		}
 
-		internal TerrainFormBank( TerrainFormBankProperties tp) : base( null)
+		internal TerrainFormBank( TerrainFormBankProperties tp) : base((Document)null)
 		{
 			objectProps.Add( tp);
 
@@ -105,7 +104,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 					list.Add( new Vector2( v.Position.x , v.Position.y));
 
 				// The top view draws the convex hull of all grid points as the outline.
-				viewMan.InsertPoly2( this , Poly2.ConvexHull( list) , Props.LineProps , Props.FillProps , V2DObjectBehaviorFlags.MoveInsert | V2DObjectBehaviorFlags.Modify | V2DObjectBehaviorFlags.Delete);
+				viewMan.InsertPoly2( this , Poly2.ConvexHull( list) , Props.LineProps , Props.FillProps , V2DObjectBehaviorFlags.Default);
 			}
 			else
 				base.Insert2DRep( viewMan);
@@ -144,15 +143,15 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 			switch( eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.CancelDialog:
+				case DialogChangeReason.FinishingDialog:
 					break;
 
 				// Temporary edits refresh only the visualization, not the vertex grid.
-				case DialogChangeReason.TempDataApplied:
+				case DialogChangeReason.VisualParamChanged:
 					UpdateVisualizationObject();
 					break;
 
-				case DialogChangeReason.DataApplied:
+				case DialogChangeReason.ApplyData:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
@@ -185,7 +184,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			args.PageDialog.Text = ResourceHelper.GetString( "strTerrainDlgTitle");
 
 			System.Collections.IList pages = AddDialogPages( args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Exclusive;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return( pages);
 		}

@@ -46,7 +46,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 		// ------------------------------------------------------------------------------------------
 
 		// Constructor for AutoTorvolio front-end.
-		internal TerrainFormDrain(TerrainFormDrainProperties props) : base(null) {
+		internal TerrainFormDrain(TerrainFormDrainProperties props) : base((Document)null) {
 
 			// This entry point takes props by reference without cloning, so the caller hands over
 			// ownership.
@@ -94,8 +94,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 					points.Add(new Vector2(v.Position.x, v.Position.y));
 				}
 				viewMan.InsertPoly2(this, Poly2.ConvexHull(points), Props.LineProps,
-					Props.FillProps, V2DObjectBehaviorFlags.Select | V2DObjectBehaviorFlags.DragDrop |
-					V2DObjectBehaviorFlags.ConstructorPoint);
+					Props.FillProps, V2DObjectBehaviorFlags.Default);
 			} else {
 				base.Insert2DRep(viewMan);
 			}
@@ -149,11 +148,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			}
 
 			switch (eventArgs.EventArgs.Reason) {
-				case DialogChangeReason.Preview: {
+				case DialogChangeReason.VisualParamChanged: {
 						UpdateVisualizationObject();
 						break;
 					}
-				case DialogChangeReason.OK: {
+				case DialogChangeReason.ApplyData: {
 						ConstructSolidGeometry();
 						visualizationObject = CreateVisualizationObject();
 						break;
@@ -203,7 +202,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 
 			args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
 			IList pageControls = AddDialogPages(args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Data | PageEventHandlingType.Children;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return pageControls;
 		}

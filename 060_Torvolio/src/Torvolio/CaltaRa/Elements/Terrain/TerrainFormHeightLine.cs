@@ -45,7 +45,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		}
 
 		internal TerrainFormHeightLine(TerrainFormHeightLineProperties props )
-			: base(null)
+			: base((Document)null)
 		{
 			this.objectProps.Add( props );
 		}
@@ -132,7 +132,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 viewMan.InsertPoly3(this, pResult,
 					polyLineProps.LineProps,
 					HatchFillProperties.Empty,
-					V2DObjectBehaviorFlags.ContextMenu | V2DObjectBehaviorFlags.HasProperties | V2DObjectBehaviorFlags.InterceptModifications);
+					V2DObjectBehaviorFlags.Default);
 			}
 		}
 
@@ -216,7 +216,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			System.Collections.IList l = this.AddDialogPages( args);
 
 			// Page changes are reported through events, including each value change.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Event | PageEventHandlingType.EventValueChanged;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return l;
 		}

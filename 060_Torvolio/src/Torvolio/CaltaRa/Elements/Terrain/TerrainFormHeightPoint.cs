@@ -7,7 +7,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore.Text;
-using Torvolio.CyCore.Extensibility.PlugInDispatch;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -37,7 +36,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       this.objectProps.Add(localProps);
     }
 
-    internal TerrainFormHeightPoint(TerrainFormHeightPointProperties newProps): base(null)
+    internal TerrainFormHeightPoint(TerrainFormHeightPointProperties newProps): base((Document)null)
     {
       this.objectProps.Add(newProps);
     }
@@ -201,7 +200,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         return null;
       args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
       System.Collections.IList	pageExtenders = this.AddDialogPages(args);
-      args.PageDialog.DataEventHandling = PageEventHandlingType.CONFIRMED | PageEventHandlingType.FIRE_APPLIED_DATA;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
       return pageExtenders;
     }
 

@@ -41,7 +41,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       this.ConstructSolidGeometry();
     }
 
-    internal TerrainFormHill(TerrainFormHillProperties newProps): base(null)
+    internal TerrainFormHill(TerrainFormHillProperties newProps): base((Document)null)
     {
       this.objectProps.Add(newProps);
       newProps.Materials.InstantiateVisuMaterials(true);
@@ -77,7 +77,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         poly.Points.Add(new Vector2(Props.Rect.rightTop));
         poly.Points.Add(new Vector2(Props.Rect.RightBottom));
         poly.Points.Add(new Vector2(Props.Rect.leftBottom));
-        viewMan.InsertPoly2(this, poly, Props.LineProps, Props.FillProps, V2DObjectBehaviorFlags.CLIPPABLE | V2DObjectBehaviorFlags.HARD | V2DObjectBehaviorFlags.STATIC);
+        viewMan.InsertPoly2(this, poly, Props.LineProps, Props.FillProps, V2DObjectBehaviorFlags.Default);
       }
       else
         base.Insert2DRep(viewMan);
@@ -119,14 +119,14 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
       switch(eventArgs.EventArgs.Reason)
       {
-        case DialogChangeReason.PROPERTY_CHANGED:
+        case DialogChangeReason.ApplyData:
         {
           this.ConstructSolidGeometry();
           this.visualizationObject = this.CreateVisualizationObject();
           break;
         }
 
-        case DialogChangeReason.VALIDATE:
+        case DialogChangeReason.VisualParamChanged:
         {
           this.UpdateVisualizationObject();
           break;
@@ -153,7 +153,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         return null;
       args.PageDialog.Text = ResourceHelper.GetString ("strTerrainDlgTitle");
       System.Collections.IList pageExtenders = this.AddDialogPages (args);
-      args.PageDialog.DataEventHandling = PageEventHandlingType.CONFIRMED | PageEventHandlingType.FIRE_APPLIED_DATA;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
       return pageExtenders;
     }
 
@@ -203,7 +203,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       if (this.Document != null)
         topLevel = AECManager.GetEnvironment(this.Document).Terrain.TopLevel;
 
-      VertexTriangle3Collection	tris=TerrainMath.DelauneyTriangulate(this.geomPoints);
+      VertexTriangle3List	tris=TerrainMath.DelauneyTriangulate(this.geomPoints);
       foreach(VertexTriangle3	tri in tris)
       {
         geoNode.AddVertex(tri.p1);
@@ -344,7 +344,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
           props.Rect.rightTop.x	= rect.rightTop.x;
           props.Rect.rightTop.y	= rect.rightTop.y;
           this.ConstructSolidGeometry();
-          CyAEC.Model.BEnvironment	env = AECManager.GetEnvironment(this.objectDocument);
+          Model.BEnvironment	env = AECManager.GetEnvironment(this.objectDocument);
           // The whole terrain is rebuilt without waiting, so it takes on the new hill shape.
           if (env != null)
             env.Terrain.TerrainObject.Rebuild(false);

@@ -10,17 +10,12 @@ using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.UI.UserActions;
-using Torvolio.CyCore.DynInputs;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.Preview;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyCore.Base;
-using Torvolio.CyCore.Util;
 using Torvolio.CyVisu.Public;
 using Util = Torvolio.PrilaZo.Serialization.Util;
 using static Torvolio.CaltaRa.Model.BTerrain;
@@ -308,7 +303,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				}
 				// Plain value changes update the existing object only; the scene is rebuilt just
 				// on commit.
-				if (eventArgs.Reason == DialogChangeReason.Commit)
+				if (eventArgs.Reason == DialogChangeReason.VisualParamChanged)
 				{
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject(previewObject.GetVisualizationObject());

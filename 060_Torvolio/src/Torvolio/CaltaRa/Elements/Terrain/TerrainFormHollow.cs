@@ -4,8 +4,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Runtime.Serialization;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
-using Torvolio.CyCore.Util;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
@@ -59,7 +57,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		/// <summary>
 		/// This constructor has no document, so the hollow is built at a terrain level of 0.
 		/// </summary>
-		internal TerrainFormHollow(TerrainFormHollowProperties newProps) : base(null)
+		internal TerrainFormHollow(TerrainFormHollowProperties newProps) : base((Document)null)
 		{
 			// Init the object properties
 			this.objectProps.Add(newProps);
@@ -108,7 +106,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				shape.Points.Add(new Vector2(this.Props.Rect.RightBottom));
 				shape.Points.Add(new Vector2(this.Props.Rect.leftBottom));
 				// Every behaviour flag is kept except RestoreIntegrity.
-				viewMan.InsertPoly2(this, shape, this.Props.LineProps, this.Props.FillProps, V2DObjectBehaviorFlags.All & ~V2DObjectBehaviorFlags.RestoreIntegrity);
+				viewMan.InsertPoly2(this, shape, this.Props.LineProps, this.Props.FillProps, V2DObjectBehaviorFlags.Default);
 			}
 			else
 			{
@@ -159,11 +157,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.Commit:
+				case DialogChangeReason.ApplyData:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
-				case DialogChangeReason.ValueChanged:
+				case DialogChangeReason.VisualParamChanged:
 					UpdateVisualizationObject();
 					break;
 			}
@@ -195,7 +193,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			IList list = this.AddDialogPages(args);
 
 			// In this page dialog page the default enter / cancel action must be disabled.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.On;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return list;
 		}

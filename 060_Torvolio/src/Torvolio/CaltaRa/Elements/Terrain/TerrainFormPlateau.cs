@@ -56,7 +56,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     }
 
     internal TerrainFormPlateau(TerrainFormPlateauProperties props)
-      : base(null)
+      : base((Document)null)
     {
       this.objectProps.Add(props);
 
@@ -93,7 +93,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         poly.Points.Add(new Vector2(this.Props.Rect.rightTop));
         poly.Points.Add(new Vector2(this.Props.Rect.RightBottom));
         poly.Points.Add(new Vector2(this.Props.Rect.leftBottom));
-        viewMan.InsertPoly2(this, poly, this.Props.LineProps, this.Props.FillProps, V2DObjectBehaviorFlags.MoveOnMirror | V2DObjectBehaviorFlags.MoveMUtilUsingInPlaceEditing | V2DObjectBehaviorFlags.ControlsVisibleMaster);
+        viewMan.InsertPoly2(this, poly, this.Props.LineProps, this.Props.FillProps, V2DObjectBehaviorFlags.Default);
         return;
       }
       base.Insert2DRep(viewMan);
@@ -122,12 +122,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       {
         switch (eventArgs.EventArgs.Reason)
         {
-          case DialogChangeReason.ValueChange:
+          case DialogChangeReason.ApplyData:
             ConstructSolidGeometry();
             this.visualizationObject = this.CreateVisualizationObject();
             break;
 
-          case DialogChangeReason.Refresh:
+          case DialogChangeReason.VisualParamChanged:
             this.UpdateVisualizationObject();
             break;
         }
@@ -162,7 +162,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
       IList pages = this.AddDialogPages(args);
 
-      args.PageDialog.DataEventHandling = PageEventHandlingType.OnlyReceive | PageEventHandlingType.SendReceive;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 
       return pages;
     }

@@ -62,7 +62,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// </summary>
         /// <param name="fromProps"></param>
         internal TerrainFormSlope(TerrainFormSlopeProperties fromProps)
-            : base(null)
+            : base((Document)null)
         {
             // The given properties are adopted as they are, not copied, so the caller must not
             // keep using them.
@@ -107,7 +107,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 poly.Points.Add(new Vector2(Props.Rect.rightTop));
                 poly.Points.Add(new Vector2(Props.Rect.RightBottom));
                 poly.Points.Add(new Vector2(Props.Rect.leftBottom));
-                viewMan.InsertPoly2(this, poly, Props.LineProps, Props.FillProps, V2DObjectBehaviorFlags.DragMove | V2DObjectBehaviorFlags.MoveEditable | V2DObjectBehaviorFlags.MovePersistent);
+                viewMan.InsertPoly2(this, poly, Props.LineProps, Props.FillProps, V2DObjectBehaviorFlags.Default);
             }
             else
                 base.Insert2DRep(viewMan);
@@ -148,11 +148,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             {
                 // A state change only refreshes the existing visualization and leaves the height
                 // grid untouched.
-                case DialogChangeReason.StateChanged:
+                case DialogChangeReason.VisualParamChanged:
                     this.UpdateVisualizationObject();
                     return;
 
-                case DialogChangeReason.DataValueChanged:
+                case DialogChangeReason.ApplyData:
                     ConstructSolidGeometry();
                     this.visualizationObject = this.CreateVisualizationObject();
                     break;
@@ -187,7 +187,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 return null;
             args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
             IList pages = AddDialogPages(args);
-            args.PageDialog.DataEventHandling = PageEventHandlingType.Custom;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
             return pages;
         }
 

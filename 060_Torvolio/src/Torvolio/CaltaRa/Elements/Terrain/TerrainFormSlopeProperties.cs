@@ -9,7 +9,6 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyCore.Event;
 using Torvolio.Preview;
 using static Torvolio.CaltaRa.Model.BTerrain;
 
@@ -259,7 +258,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			else
 				slope.ApplyDataToObject( this, eventArgs );
 
-			if( eventArgs.Reason == DialogChangeReason.ValueChanged )
+			if( eventArgs.Reason == DialogChangeReason.VisualParamChanged )
 			{
 				preview.Scene.ClearScene();
 				preview.Scene.AddObject( slope.GetVisualizationObject() );

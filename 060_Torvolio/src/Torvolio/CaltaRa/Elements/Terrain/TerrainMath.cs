@@ -5,8 +5,6 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyCore;
-using Torvolio.CyCore.ViewMap;
-using Torvolio.CyCore.ViewMap.ViewVisu;
 using Torvolio.PrilaZo;
 using ViewManTopView=Torvolio.CyCore.ViewManTopView;
 
@@ -92,7 +90,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             left.Points.AddRange( right.Points );
             left.Closed = true;
 
-            if( left.Winding == PolyWinding.Clockwise )
+            if( left.Winding == Util.WindingRule.Clockwise )
                 left.Revert();
 
             return left;

@@ -10,8 +10,6 @@ using Torvolio.PrilaZo.Drawing;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Base.Tools;
-using Torvolio.CyCore.GuiFoil;
 
 namespace Torvolio.CaltaRa.Elements.Wall
 {

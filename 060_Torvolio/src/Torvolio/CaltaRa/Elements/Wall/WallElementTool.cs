@@ -11,12 +11,9 @@ using Torvolio.PrilaZo;
 using Torvolio.CyVisu.Public;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Point;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Render;
-using Torvolio.CyCore.Base.Tools;
 using Torvolio.CaltaRa.Elements.Openings;
 
 namespace Torvolio.CaltaRa.Elements.Wall
@@ -293,7 +290,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         {
             // The arrow file is optional. If it is missing or fails to load, arrowObject and
             // arrowEdges are both null, and users of them must check.
-            String path = Application.StartupPath + "\\Data\\Arrow.cyg";
+            String path = System.Windows.Forms.Application.StartupPath + "\\Data\\Arrow.cyg";
             if(System.IO.File.Exists(path)) {
                 try {
                     arrowObject = SceneManager.LoadSceneNode(path);

@@ -777,6 +777,234 @@ namespace Torvolio.CaltaRa.Elements.Wall
         }
 
         /// <summary>
+        /// Joins walls of different thickness when one end of L sits fully against the end of U.
+        /// The thinner wall's end then lies inside or along the thicker wall's end edge.
+        /// </summary>
+        private static bool CheckAtWallEndLeftSideToCorner(BaseWall L, IntersectionLocation F, BaseWall U, IntersectionLocation P)
+        {
+            // this test excludes walls of equal thickness
+            if (Util.NearEqual(L.Thickness, U.Thickness))
+                return false;
+            //
+            WallSegment LS = null;
+            WallSegment LS2 = null;
+            WallSegment LE1 = null;
+            WallSegment RE1 = null;
+            WallSegment next = null;
+            bool hit = false;
+            //
+            switch (F)
+            {
+                case IntersectionLocation.Beginning:
+                    switch (P)
+                    {
+                        case IntersectionLocation.Beginning:
+                            hit = false;
+
+                            // The two checks test L's long edges, 0–1 and 2–3, against U's end
+                            // edge. If neither crosses it, L's end may lie entirely inside U's
+                            // outline.
+                            var test4 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[0], L.TopViewEdgesIntersected[1],
+                            U.TopViewEdgesIntersected[0], U.TopViewEdgesIntersected[3]);
+
+                            var test5 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[2], L.TopViewEdgesIntersected[3],
+                            U.TopViewEdgesIntersected[0], U.TopViewEdgesIntersected[3]);
+
+                            // The hit case covers the situation where both end corners of L are
+                            // inside U's outline without crossing U's end edge. If this is not the
+                            // case, both corners must lie on U's end edge, or the case is
+                            // abandoned.
+                            if (test4.Type == Intersection2.LineIntersectionType.NoIntersection && test5.Type == Intersection2.LineIntersectionType.NoIntersection)
+                            {
+                                if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[0], false, false))
+                                {
+                                    if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[3], false, false))
+                                    {
+                                        hit = true;
+                                    }
+                                }
+                            }
+
+                            // Whether hit is true or both corners lie on U's end edge, the same
+                            // rebuild follows.
+                            if (hit == false)
+                            {
+                                if (!L.TopViewEdgesIntersected[0].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                    U.TopViewEdgesIntersected[3], false, dlz))
+                                    break;
+                                if (!L.TopViewEdgesIntersected[3].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                    U.TopViewEdgesIntersected[3], false, dlz))
+                                    break;
+                            }
+                            //
+                            L.WallSides[3].Segments.Clear();
+                            // The true and false arguments passed to F differ between the two
+                            // segments, and they must stay paired with the link order used below.
+                            LS = WallIntersector.getMatchingSegment(L, 0, true);
+                            LS2 = WallIntersector.getMatchingSegment(L, 2, false);
+                            //
+                            U.WallSides[3].Segments.Clear();
+                            RE1 = new WallSegment(U.WallSides[3],
+                                U.TopViewEdgesIntersected[3], U.TopViewEdgesIntersected[0]);
+                            U.WallSides[3].Segments.Add(RE1);
+                            // The neighbour of the new segment is taken before the links are made,
+                            // so that L's outline can be closed back onto U after it.
+                            next = WallIntersector.InsertWallSegment2(RE1, false);
+                            // Linking U's edge into L's start and L's far side into the neighbour
+                            // makes a single outline that runs around the narrower wall's end.
+                            WallIntersector.addWallSegmentMatch(RE1, LS);
+                            WallIntersector.addWallSegmentMatch(LS2, next);
+                            return true;
+                        case IntersectionLocation.End:
+                            hit = false;
+
+                            var test0 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[0], L.TopViewEdgesIntersected[1],
+                            U.TopViewEdgesIntersected[1], U.TopViewEdgesIntersected[2]);
+
+                            var test1 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[2], L.TopViewEdgesIntersected[3],
+                            U.TopViewEdgesIntersected[1], U.TopViewEdgesIntersected[2]);
+
+                            if (test0.Type == Intersection2.LineIntersectionType.NoIntersection && test1.Type == Intersection2.LineIntersectionType.NoIntersection)
+                            {
+                                if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[0], false, false))
+                                {
+                                    if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[3], false, false))
+                                    {
+                                        hit = true;
+                                    }
+                                }
+                            }
+
+                            if (hit == false)
+                            {
+                                if (!L.TopViewEdgesIntersected[0].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                    U.TopViewEdgesIntersected[2], false, dlz))
+                                    break;
+                                if (!L.TopViewEdgesIntersected[3].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                    U.TopViewEdgesIntersected[2], false, dlz))
+                                    break;
+                            }
+                            //
+                            L.WallSides[3].Segments.Clear();
+                            // This is the same L rebuild as in the case where U meets at its
+                            // beginning. Only U's side and edge differ.
+                            LS = WallIntersector.getMatchingSegment(L, 0, true);
+                            LS2 = WallIntersector.getMatchingSegment(L, 2, false);
+                            //
+                            U.WallSides[1].Segments.Clear();
+                            LE1 = new WallSegment(U.WallSides[1],
+                                U.TopViewEdgesIntersected[1], U.TopViewEdgesIntersected[2]);
+                            U.WallSides[1].Segments.Add(LE1);
+                            next = WallIntersector.InsertWallSegment2(LE1, false);
+                            WallIntersector.addWallSegmentMatch(LE1, LS);
+                            WallIntersector.addWallSegmentMatch(LS2, next);
+                            return true;
+                    }
+                    break;
+                case IntersectionLocation.End:
+                    switch (P)
+                    {
+                        case IntersectionLocation.Beginning:
+                            hit = false;
+
+                            var test0 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[0], L.TopViewEdgesIntersected[1],
+                            U.TopViewEdgesIntersected[0], U.TopViewEdgesIntersected[3]);
+
+                            var test1 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[2], L.TopViewEdgesIntersected[3],
+                            U.TopViewEdgesIntersected[0], U.TopViewEdgesIntersected[3]);
+
+                            if (test0.Type == Intersection2.LineIntersectionType.NoIntersection && test1.Type == Intersection2.LineIntersectionType.NoIntersection)
+                            {
+                                if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[1], false, false))
+                                {
+                                    if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[2], false, false))
+                                    {
+                                        hit = true;
+                                    }
+                                }
+                            }
+
+                            if (hit == false)
+                            {
+                                if (!L.TopViewEdgesIntersected[1].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                    U.TopViewEdgesIntersected[3], false, dlz))
+                                    break;
+                                if (!L.TopViewEdgesIntersected[2].OnLineSegment(U.TopViewEdgesIntersected[0],
+                                    U.TopViewEdgesIntersected[3], false, dlz))
+                                    break;
+                            }
+                            //
+                            L.WallSides[1].Segments.Clear();
+                            LS = WallIntersector.getMatchingSegment(L, 0, false);
+                            LS2 = WallIntersector.getMatchingSegment(L, 2, true);
+                            //
+                            U.WallSides[3].Segments.Clear();
+                            RE1 = new WallSegment(U.WallSides[3],
+                                U.TopViewEdgesIntersected[3], U.TopViewEdgesIntersected[0]);
+                            U.WallSides[3].Segments.Add(RE1);
+                            next = WallIntersector.InsertWallSegment2(RE1, false);
+                            WallIntersector.addWallSegmentMatch(LS, next);
+                            WallIntersector.addWallSegmentMatch(RE1, LS2);
+                            return true;
+                        case IntersectionLocation.End:
+                            hit = false;
+
+                            var test2 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[0], L.TopViewEdgesIntersected[1],
+                            U.TopViewEdgesIntersected[1], U.TopViewEdgesIntersected[2]);
+
+                            var test3 = Intersection2.IntersectionTwoLines(
+                            L.TopViewEdgesIntersected[2], L.TopViewEdgesIntersected[3],
+                            U.TopViewEdgesIntersected[1], U.TopViewEdgesIntersected[2]);
+
+                            if (test2.Type == Intersection2.LineIntersectionType.NoIntersection && test3.Type == Intersection2.LineIntersectionType.NoIntersection)
+                            {
+                                if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[1], false, false))
+                                {
+                                    if (U.TopViewEdgesIntersected.IsPointInside(L.TopViewEdgesIntersected[2], false, false))
+                                    {
+                                        hit = true;
+                                    }
+                                }
+                            }
+
+                            if (hit == false)
+                            {
+                                if (!L.TopViewEdgesIntersected[1].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                    U.TopViewEdgesIntersected[2], false, dlz))
+                                    break;
+                                if (!L.TopViewEdgesIntersected[2].OnLineSegment(U.TopViewEdgesIntersected[1],
+                                    U.TopViewEdgesIntersected[2], false, dlz))
+                                    break;
+                            }
+                            //
+                            L.WallSides[1].Segments.Clear();
+                            // At the end of L, segments 0 and 2 are taken with their arguments the
+                            // other way round compared with the beginning of L.
+                            LS = WallIntersector.getMatchingSegment(L, 0, false);
+                            LS2 = WallIntersector.getMatchingSegment(L, 2, true);
+                            //
+                            U.WallSides[1].Segments.Clear();
+                            LE1 = new WallSegment(U.WallSides[1],
+                                U.TopViewEdgesIntersected[1], U.TopViewEdgesIntersected[2]);
+                            U.WallSides[1].Segments.Add(LE1);
+                            next = WallIntersector.InsertWallSegment2(LE1, false);
+                            WallIntersector.addWallSegmentMatch(LS, next);
+                            WallIntersector.addWallSegmentMatch(LE1, LS2);
+                            return true;
+                    }
+                    break;
+            }
+            return false;
+        }
+
+        /// <summary>
         /// Joins parallel walls that partly overlap. Exactly one end corner of L lies inside U's
         /// outline; if both lie inside, or neither does, this test does not apply.
         /// </summary>
@@ -1201,8 +1429,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
                         return true;
                     }
                 }
-                poly1.CopyValuesFrom((IGeo2D)wall1.TopViewEdgesIntersected);
-                poly2.CopyValuesFrom((IGeo2D)wall2.TopViewEdgesIntersected);
+                poly1.CopyValuesFrom(wall1.TopViewEdgesIntersected);
+                poly2.CopyValuesFrom(wall2.TopViewEdgesIntersected);
             }
             return false;
         }
@@ -1245,15 +1473,15 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 intersectionTwoLines = Intersection2.IntersectionTwoLines(line, ws);
                 if (intersectionTwoLines.Hit)
                 {
-                    if (intersectionTwoLines.Type == Intersection2.LineIntersectionType.LinesAreEqual)
+                    if (intersectionTwoLines.Type == Intersection2.LineIntersectionType.Collinear)
                     {
                         return ws;
                     }
-                    else if (inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.ParallelsInside)
+                    else if (inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.Collinear)
                     {
                         return ws;
                     }
-                    else if (!inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.AreIntersecting)
+                    else if (!inside && intersectionTwoLines.Type == Intersection2.LineIntersectionType.InsideBoth)
                     {
                         return ws;
                     }
@@ -1267,7 +1495,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             foreach (WallSegment wallsegment in w.WallSides[side].Segments)
             {
                 lineIntersectionResult = Intersection2.IntersectionTwoLines((Line2)wallsegment, line);
-                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
+                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
                     return wallsegment;
             }
             return (WallSegment)null;
@@ -1278,7 +1506,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             foreach (WallSegment wallsegment in w.WallSides[side].Segments)
             {
                 lineIntersectionResult = Intersection2.IntersectionTwoLines(line, (Line2)wallsegment);
-                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
+                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
@@ -1295,17 +1523,17 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // Unlike the other overloads, the Hit flag is not checked here, and only the
                 // intersection type is used.
                 lineIntersectionResult = Intersection2.IntersectionTwoLines(line, (Line2)wallsegment);
-                if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
+                if (lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
                 }
-                if (inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.ParallelsInside)
+                if (inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
                 }
-                if (!inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.AreIntersecting)
+                if (!inside && lineIntersectionResult.Type == Intersection2.LineIntersectionType.InsideBoth)
                 {
                     pnt.CopyValuesFrom(lineIntersectionResult.IntersectionPoint);
                     return wallsegment;
@@ -1326,7 +1554,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             foreach (WallSegment wallsegment2 in w.WallSides[side].Segments)
             {
                 lineIntersectionResult = Intersection2.IntersectionTwoLines(line, (Line2)wallsegment2);
-                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.LinesAreEqual)
+                if (lineIntersectionResult.Hit && lineIntersectionResult.Type == Intersection2.LineIntersectionType.Collinear)
                 {
                     if (first)
                     {

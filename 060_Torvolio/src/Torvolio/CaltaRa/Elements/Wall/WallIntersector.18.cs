@@ -4,10 +4,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Drawing;
-using Torvolio.CyCore.Drawing.Aec;
-using Torvolio.CyCore.Data;
-using Torvolio.CyCore.Data.Database;
 using Torvolio.CaltaRa.Collections;
 
 namespace Torvolio.CaltaRa.Elements.Wall

@@ -1,11 +1,6 @@
 using System;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Data;
-using Torvolio.CyCore.Graphics;
-using Torvolio.CyCore.Keeper;
-using Torvolio.CyCore.Properties;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo;

@@ -144,6 +144,23 @@ namespace Torvolio.CaltaRa.Elements.Wall
         private static void linkSegments(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
         private static void addWallSegmentMatch(WallSegment seg1, WallSegment seg2) { DoubleLinkWallSegments(seg1, seg2); }
         private static void addWallSegmentMatch(WallSegment seg1, WallSegment seg2, Vector2 point) { SetNextPrev(seg1, seg2, point); }
+        private static WallSegment dmi(WallSegment src, bool begin) { return InsertWallSegment2(src, begin); }
+        private static void dmj(WallSegment target, BaseWall wall, int side, bool begin) { AdjustConnectionCornerExtraWall(target, wall, side, begin); }
+        private static void dmd(BaseWall wall, BaseObjectCollList collList) { AddWallToBaseObjectCollList(wall, collList); }
+        private static void dmg(WallSegmentList segments) { CleanSegmentCollection(segments); }
+        private static bool dmn(WallSegment first, WallSegment second, bool nonInter, ref Vector2 v) { return CalcNearWallApexPoint(first, second, nonInter, ref v); }
+        private static bool dmw(BaseWall wall1, BaseWall wall2) { return HitSecKindOfWall(wall1, wall2); }
+        private static void dny(BaseWall wall, IntersectionLocation location) { ReleaseWallEnd(wall, location); }
+        private static IntersectionLocation dof(BaseWall wall, BaseWall other) { return GetIntersectionLocation(wall, other); }
+        private static bool dpc(BaseWall wall, BaseWall other) { return WallsAreOverlapping(wall, other); }
+        private static WallSegment dpe(BaseWall wall, int side, Vector2 p1, Vector2 p2) { return getMatchingSegment(wall, side, p1, p2); }
+        private static WallSegment dpf(BaseWall wall, int side, Line2 line) { return getMatchingSegment(wall, side, line); }
+        private static WallSegment dpf(BaseWall wall, int side, Line2 line, bool inside) { return getMatchingSegment(wall, side, line, inside); }
+        private static bool dpj(BaseWall wall1, IntersectionLocation loc1, BaseWall wall2, IntersectionLocation loc2) { return SplitCrossingDividingWalls(wall1, loc1, wall2, loc2); }
+        private static BaseWall dpo(BaseWall wall, IntersectionLocation loc, BaseObjectCollList walls, BaseObjectCollList visited, bool w) { return FindNextWallByAngle(wall, loc, walls, visited, w); }
+        private static void dpq(WallSegment seg1, WallSegment seg2, IntersectionLocation loc1, IntersectionLocation loc2) { JoinSegmentsAtCorner(seg1, seg2, loc1, loc2); }
+        private static bool dnf(BaseWall wall, BaseWall other, bool atBeginning) { return TwoWallsBetween(wall, other, atBeginning, false); }
+        private static IntersectionLocation doh(BaseWall wall, BaseWall other) { return GetEdgeLocation(wall, other); }
 
         /// <summary>
         /// Finds the segment that continues seg at one end: with checkP1 true a candidate must

@@ -31,11 +31,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
 					// Both ends of the start side must lie on the same long side of the other
 					// wall, within the dlz tolerance. If only one end touches, this is not counted
 					// as flush, and the corner test below decides.
-					if (line.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && line.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz))
+					if (line.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz) && line.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz))
 					{
 						return true;
 					}
-					if (line.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && line.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz))
+					if (line.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz) && line.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz))
 					{
 						return true;
 					}
@@ -51,11 +51,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				}
 				// End side: edge 1-2, tested the same way as the start side.
 				Torvolio.CyMath.Geo2D.Line2 line2 = new Torvolio.CyMath.Geo2D.Line2(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2]);
-				if (line2.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && line2.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz))
+				if (line2.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz) && line2.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz))
 				{
 					return true;
 				}
-				if (line2.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && line2.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz))
+				if (line2.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz) && line2.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz))
 				{
 					return true;
 				}
@@ -75,11 +75,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				if (atStart)
 				{
 					Torvolio.CyMath.Geo2D.Line2 line3 = new Torvolio.CyMath.Geo2D.Line2(wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[3]);
-					if (line3.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && line3.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz))
+					if (line3.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz) && line3.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz))
 					{
 						return true;
 					}
-					if (line3.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && line3.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz))
+					if (line3.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz) && line3.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz))
 					{
 						return true;
 					}
@@ -90,11 +90,11 @@ namespace Torvolio.CaltaRa.Elements.Wall
 					return false;
 				}
 				Torvolio.CyMath.Geo2D.Line2 line4 = new Torvolio.CyMath.Geo2D.Line2(wall.TopViewEdgesIntersected[1], wall.TopViewEdgesIntersected[2]);
-				if (line4.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz) && line4.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], WallIntersector.dlz))
+				if (line4.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz) && line4.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[0], otherWall.TopViewEdgesIntersected[1], true, WallIntersector.dlz))
 				{
 					return true;
 				}
-				if (line4.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz) && line4.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], WallIntersector.dlz))
+				if (line4.p1.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz) && line4.p2.OnLineSegment(otherWall.TopViewEdgesIntersected[2], otherWall.TopViewEdgesIntersected[3], true, WallIntersector.dlz))
 				{
 					return true;
 				}

@@ -1,6 +1,7 @@
 using System;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
+using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CaltaRa.Collections;
@@ -47,7 +48,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     j = Intersection2.IntersectionTwoLines(i, c);
                     // Only a hit that lies on one of the two segments causes a split. Crossings
                     // that lie only on the extended lines are ignored.
-                    if (j.Hit && j.Type == Intersection2.LineIntersectionType.PointOnOne)
+                    if (j.Hit && j.Type == Intersection2.LineIntersectionType.InsideLine1)
                     {
                         if (i.WallSide.Location != WallFaceLocation.Front && i.WallSide.Location != WallFaceLocation.Rear && c.p1.NearEqual(j.IntersectionPoint) && i.p2.NearEqual(j.IntersectionPoint) || c.p2.NearEqual(j.IntersectionPoint) && i.p1.NearEqual(j.IntersectionPoint))
                         {
@@ -63,7 +64,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             Intersection2.LineIntersectionResult n = Intersection2.IntersectionTwoLines(c.p1, c.p2, m.TopViewEdgesIntersected[l], m.TopViewEdgesIntersected[l + 1]);
                             // When c crosses that outline edge, the shared end point is left alone
                             // and this segment is not split.
-                            if (n.Hit && n.Type == Intersection2.LineIntersectionType.PointOnOne)
+                            if (n.Hit && n.Type == Intersection2.LineIntersectionType.InsideLine1)
                             {
                                 continue;
                             }
@@ -697,7 +698,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // The end of b must lie on c's outline edge from corner 1 to corner 2, or on
                 // corner 1 itself. The check that it is not already at the corner avoids reworking
                 // a corner joint.
-                if (l.p1.OnLineSegment(c.TopViewEdgesIntersected[1], c.TopViewEdgesIntersected[2], dlz) || l.p1.NearEqual(c.TopViewEdgesIntersected[1], dlz))
+                if (l.p1.OnLineSegment(c.TopViewEdgesIntersected[1], c.TopViewEdgesIntersected[2], true, dlz) || l.p1.NearEqual(c.TopViewEdgesIntersected[1], dlz))
                 {
                     if (!l.p2.NearEqual(c.TopViewEdgesIntersected[1], dlz) && !l.p1.NearEqual(c.TopViewEdgesIntersected[1], dlz))
                     {
@@ -729,7 +730,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 }
                 // This is the same test against c's opposite edge from corner 3 to corner 0, with
                 // c's sides 2 and 0 swapped.
-                if ((l.p1.OnLineSegment(c.TopViewEdgesIntersected[3], c.TopViewEdgesIntersected[0], dlz) || l.p1.NearEqual(c.TopViewEdgesIntersected[3], dlz)) && (!l.p1.NearEqual(c.TopViewEdgesIntersected[0], dlz) && !l.p2.NearEqual(c.TopViewEdgesIntersected[3], dlz)))
+                if ((l.p1.OnLineSegment(c.TopViewEdgesIntersected[3], c.TopViewEdgesIntersected[0], true, dlz) || l.p1.NearEqual(c.TopViewEdgesIntersected[3], dlz)) && (!l.p1.NearEqual(c.TopViewEdgesIntersected[0], dlz) && !l.p2.NearEqual(c.TopViewEdgesIntersected[3], dlz)))
                 {
                     WallSegment p = dml(c, 2, false);
                     WallSegment r = dml(c, 0, true);
@@ -763,7 +764,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 WallSegment t = dml(b, e, true);
                 // For the end of b, p2 is tested, and the matching corners are 2 and 0 instead of
                 // 1 and 3.
-                if (s.p2.OnLineSegment(c.TopViewEdgesIntersected[1], c.TopViewEdgesIntersected[2], dlz) || s.p2.NearEqual(c.TopViewEdgesIntersected[2], dlz))
+                if (s.p2.OnLineSegment(c.TopViewEdgesIntersected[1], c.TopViewEdgesIntersected[2], true, dlz) || s.p2.NearEqual(c.TopViewEdgesIntersected[2], dlz))
                 {
                     if (!s.p2.NearEqual(c.TopViewEdgesIntersected[1], dlz) && !s.p1.NearEqual(c.TopViewEdgesIntersected[2], dlz))
                     {
@@ -789,7 +790,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                         }
                     }
                 }
-                if (s.p2.OnLineSegment(c.TopViewEdgesIntersected[3], c.TopViewEdgesIntersected[0], dlz) || s.p2.NearEqual(c.TopViewEdgesIntersected[0], dlz))
+                if (s.p2.OnLineSegment(c.TopViewEdgesIntersected[3], c.TopViewEdgesIntersected[0], true, dlz) || s.p2.NearEqual(c.TopViewEdgesIntersected[0], dlz))
                 {
                     if (!s.p2.NearEqual(c.TopViewEdgesIntersected[3], dlz) && !s.p1.NearEqual(c.TopViewEdgesIntersected[0], dlz))
                     {

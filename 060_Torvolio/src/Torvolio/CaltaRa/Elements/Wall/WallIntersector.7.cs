@@ -6,11 +6,9 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CyCore;
-using Torvolio.CyCore.CommandCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyVisu;
-using Torvolio.CyCore.Elements;
 
 namespace Torvolio.CaltaRa.Elements.Wall
 {
@@ -103,7 +101,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 oppositeSegment.p1, oppositeSegment.p2, segment.p1, segment.p2);
                             if (result.Hit)
                             {
-                                if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
+                                if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
                                     (result.Type == Intersection2.LineIntersectionType.Intersect))
                                 {
                                     // The tail keeps the part of the segment from the cut point
@@ -154,7 +152,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     oppositeSegment.p1, oppositeSegment.p2, candidate.p1, candidate.p2);
                                 if (result.Hit)
                                 {
-                                    if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
+                                    if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
                                         (result.Type == Intersection2.LineIntersectionType.Intersect))
                                     {
                                         var splitSegment = new WallSegment(candidate);
@@ -209,7 +207,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                         {
                                             // The point is compared with the direction p1→p2. When
                                             // it lies behind p1, the segment is extended backwards
@@ -242,7 +240,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -282,7 +280,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                         {
                                             if (!otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                     result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -309,7 +307,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -391,7 +389,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 oppositeSegment.p1, oppositeSegment.p2, segment.p1, segment.p2);
                             if (result.Hit)
                             {
-                                if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
+                                if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
                                     (result.Type == Intersection2.LineIntersectionType.Intersect))
                                 {
                                     var headSegment = new WallSegment(segment);
@@ -431,7 +429,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                     oppositeSegment.p1, oppositeSegment.p2, candidate.p1, candidate.p2);
                                 if (result.Hit)
                                 {
-                                    if ((result.Type == Intersection2.LineIntersectionType.PointTouching) ||
+                                    if ((result.Type == Intersection2.LineIntersectionType.InsideBoth) ||
                                         (result.Type == Intersection2.LineIntersectionType.Intersect))
                                     {
                                         var splitSegment = new WallSegment(candidate);
@@ -473,7 +471,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                         {
                                             if (!otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                     result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -499,7 +497,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -535,7 +533,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                         oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                     if (result.Hit)
                                     {
-                                        if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                        if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                         {
                                             if (!otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                     result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))
@@ -561,7 +559,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                                 oppositeSegment.p1, oppositeSegment.p2, otherSideSegment.p1, otherSideSegment.p2);
                                             if (result.Hit)
                                             {
-                                                if (result.Type == Intersection2.LineIntersectionType.LinesIntersect)
+                                                if (result.Type == Intersection2.LineIntersectionType.InsideBoth)
                                                 {
                                                     if (otherSideSegment.p2.SubtractNormalized(otherSideSegment.p1).NearEqual(
                                                             result.IntersectionPoint.SubtractNormalized(otherSideSegment.p1), dlz))

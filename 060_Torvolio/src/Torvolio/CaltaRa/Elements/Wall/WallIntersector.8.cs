@@ -1,6 +1,5 @@
 using System;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Layers;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Geo2D;
 using Infragistics.Win.Misc;
@@ -148,7 +147,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // return.
                 Intersection2.LineIntersectionResult hh = Intersection2.IntersectionTwoLines(firstWallSegment.p1, firstWallSegment.p2, secondWallSegment.p1, secondWallSegment.p2);
 
-                if (hh.Hit && hh.Type == Torvolio.CyMath.Geo2D.Intersection2.LineIntersectionType.IntersectionPoint)
+                if (hh.Hit && hh.Type == Torvolio.CyMath.Geo2D.Intersection2.LineIntersectionType.InsideBoth)
                 {
                     //Now we need to condition the wall segments of both walls to work together
                     if(k== 0 || k == 3)
@@ -249,7 +248,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             // This repeats the same rebuild for each joined wall, so their polygons match the
             // segments changed on this wall.
-            foreach(var ww in wall.intersectedWalls)
+            foreach(IntersectionWall ww in wall.intersectedWalls)
             {
                 var wwall = wall.Document.FindBaseObjectByGuid(ww.WallGuid) as BaseWall;
                 if(wwall != null)
@@ -531,7 +530,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             Line2 lineSegment = new Line2(first.p2, second.p1);
 
                             Intersection2.LineIntersectionResult result = Intersection2.IntersectionTwoLines(firstWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
                             {
                                 WallSegment end = second.Next;
 
@@ -543,7 +542,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             }
 
                             result = Intersection2.IntersectionTwoLines(lastWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
                             {
                                 WallSegment end = second.Next;
 
@@ -609,7 +608,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             Line2 lineSegment = new Line2(first.p2, second.p1);
 
                             Intersection2.LineIntersectionResult result = Intersection2.IntersectionTwoLines(firstWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
                             {
                                 WallSegment end = second.Next;
 
@@ -621,7 +620,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                             }
 
                             result = Intersection2.IntersectionTwoLines(lastWallSegment, lineSegment);
-                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.SegmentIntersection)
+                            if (result.Hit && result.Type == Intersection2.LineIntersectionType.InsideBoth)
                             {
                                 WallSegment end = second.Next;
 
@@ -756,7 +755,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     {
                         // Which location wall records depends on the face of whichever found
                         // segment is not null. If both are set, both records are added.
-                        if (first.WallSide.Location == WallFaceLocation.Center)
+                        if (first.WallSide.Location == WallFaceLocation.Right)
                             wall.AddToIntersectedWalls(wallToBeModified, IntersectionLocation.Beginning);
 
                         if (first.WallSide.Location == WallFaceLocation.Left)
@@ -766,7 +765,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                     if (last != null)
                     {
-                        if (last.WallSide.Location == WallFaceLocation.Center)
+                        if (last.WallSide.Location == WallFaceLocation.Right)
                             wall.AddToIntersectedWalls(wallToBeModified, IntersectionLocation.End);
 
                         if (last.WallSide.Location == WallFaceLocation.Left)

@@ -49,7 +49,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				{
 					continue;
 				}
-				ObjectGuid objectGuid = baseWall.ObjectGuid;
+				System.Guid objectGuid = baseWall.ObjectGuid;
 				// Reaching the wall itself either ends the scan or skips it, depending on
 				// stopAtSelf; the order of the foil list therefore decides which neighbours are
 				// considered.
@@ -96,7 +96,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 					Line2 line = new Line2(baseWall.CenterLine);
 					Line2 line2 = new Line2(wall.CenterLine);
 					Intersection2.LineIntersectionResult lineIntersectionResult2 = Intersection2.IntersectionTwoLines(line, line2);
-					if (lineIntersectionResult2.Hit && lineIntersectionResult2.Type == Intersection2.LineIntersectionType.InsidePoint)
+					if (lineIntersectionResult2.Hit && lineIntersectionResult2.Type == Intersection2.LineIntersectionType.InsideBoth)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
@@ -108,13 +108,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				{
 					Line2 line3 = new Line2(baseWall.CenterLine);
 					Intersection2.LineIntersectionResult lineIntersectionResult3 = Intersection2.IntersectionTwoLines(line3.p1, line3.p2, wall.TopViewEdgesIntersected[0], wall.TopViewEdgesIntersected[1]);
-					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsidePoint)
+					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsideBoth)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
 					}
 					lineIntersectionResult3 = Intersection2.IntersectionTwoLines(line3.p1, line3.p2, wall.TopViewEdgesIntersected[2], wall.TopViewEdgesIntersected[3]);
-					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsidePoint)
+					if (lineIntersectionResult3.Hit && lineIntersectionResult3.Type == Intersection2.LineIntersectionType.InsideBoth)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
@@ -124,13 +124,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
 				{
 					Line2 line4 = new Line2(wall.CenterLine);
 					Intersection2.LineIntersectionResult lineIntersectionResult4 = Intersection2.IntersectionTwoLines(line4.p1, line4.p2, baseWall.TopViewEdgesIntersected[0], baseWall.TopViewEdgesIntersected[1]);
-					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsidePoint)
+					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsideBoth)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
 					}
 					lineIntersectionResult4 = Intersection2.IntersectionTwoLines(line4.p1, line4.p2, baseWall.TopViewEdgesIntersected[2], baseWall.TopViewEdgesIntersected[3]);
-					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsidePoint)
+					if (lineIntersectionResult4.Hit && lineIntersectionResult4.Type == Intersection2.LineIntersectionType.InsideBoth)
 					{
 						baseObjectCollList.Add(baseWall);
 						continue;
@@ -209,7 +209,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 						// When corner 0 lies on the candidate's edge, only the centre line start
 						// is moved to the foot of the perpendicular, and Reset rebuilds the
 						// outline from it.
-						if (wall.TopViewEdges[0].OnLineSegment(edge.p1, edge.p2, dlz) && Intersection2.IntersectionTwoLines(wall.TopViewEdges[0], wall.TopViewEdges[1], edge.p1, edge.p2).Hit)
+						if (wall.TopViewEdges[0].OnLineSegment(edge.p1, edge.p2, true, dlz) && Intersection2.IntersectionTwoLines(wall.TopViewEdges[0], wall.TopViewEdges[1], edge.p1, edge.p2).Hit)
 						{
 							Vector2 foot = edge.PerpendicularPoint(start);
 							if (foot != null)
@@ -222,12 +222,12 @@ namespace Torvolio.CaltaRa.Elements.Wall
 								break;
 							}
 						}
-						if (wall.TopViewEdges[3].OnLineSegment(edge.p1, edge.p2, dlz))
+						if (wall.TopViewEdges[3].OnLineSegment(edge.p1, edge.p2, true, dlz))
 						{
 							Intersection2.LineIntersectionResult lineIntersectionResult5 = Intersection2.IntersectionTwoLines(wall.TopViewEdges[2], wall.TopViewEdges[3], edge.p1, edge.p2);
 							// Only a single crossing point is used; collinear overlaps leave the
 							// corner where it is.
-							if (lineIntersectionResult5.Hit && lineIntersectionResult5.Type == Intersection2.LineIntersectionType.OneIntersect)
+							if (lineIntersectionResult5.Hit && lineIntersectionResult5.Type == Intersection2.LineIntersectionType.InsideBoth)
 							{
 								wall.TopViewEdges[3].GetDistanceTo(lineIntersectionResult5.IntersectionPoint);
 								wall.TopViewEdges[3].CopyValuesFrom(lineIntersectionResult5.IntersectionPoint);
@@ -238,10 +238,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
 								break;
 							}
 						}
-						if (wall.TopViewEdges[1].OnLineSegment(edge.p1, edge.p2, dlz))
+						if (wall.TopViewEdges[1].OnLineSegment(edge.p1, edge.p2, true, dlz))
 						{
 							Intersection2.LineIntersectionResult lineIntersectionResult6 = Intersection2.IntersectionTwoLines(wall.TopViewEdges[0], wall.TopViewEdges[1], edge.p1, edge.p2);
-							if (lineIntersectionResult6.Hit && lineIntersectionResult6.Type == Intersection2.LineIntersectionType.OneIntersect)
+							if (lineIntersectionResult6.Hit && lineIntersectionResult6.Type == Intersection2.LineIntersectionType.InsideBoth)
 							{
 								wall.TopViewEdges[1].GetDistanceTo(lineIntersectionResult6.IntersectionPoint);
 								wall.TopViewEdges[1].CopyValuesFrom(lineIntersectionResult6.IntersectionPoint);
@@ -252,10 +252,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
 								break;
 							}
 						}
-						if (wall.TopViewEdges[2].OnLineSegment(edge.p1, edge.p2, dlz))
+						if (wall.TopViewEdges[2].OnLineSegment(edge.p1, edge.p2, true, dlz))
 						{
 							Intersection2.LineIntersectionResult lineIntersectionResult7 = Intersection2.IntersectionTwoLines(wall.TopViewEdges[3], wall.TopViewEdges[2], edge.p1, edge.p2);
-							if (lineIntersectionResult7.Hit && lineIntersectionResult7.Type == Intersection2.LineIntersectionType.OneIntersect)
+							if (lineIntersectionResult7.Hit && lineIntersectionResult7.Type == Intersection2.LineIntersectionType.InsideBoth)
 							{
 								wall.TopViewEdges[2].GetDistanceTo(lineIntersectionResult7.IntersectionPoint);
 								wall.TopViewEdges[2].CopyValuesFrom(lineIntersectionResult7.IntersectionPoint);

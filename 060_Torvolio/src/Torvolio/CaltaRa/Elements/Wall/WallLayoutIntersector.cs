@@ -79,8 +79,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
             )
         {
             for (int i = 0; i < baseWall.intersectedWalls.Count; ++i)
-                if (baseWall.intersectedWalls[i].WallGuid == wall.ObjectGuid)
-                    return baseWall.intersectedWalls[i].Location;
+                if (((IntersectionWall)baseWall.intersectedWalls[i]).WallGuid == wall.ObjectGuid)
+                    return ((IntersectionWall)baseWall.intersectedWalls[i]).Location;
 
             return IntersectionLocation.None;
         }

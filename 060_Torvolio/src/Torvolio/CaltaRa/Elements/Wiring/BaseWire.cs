@@ -118,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 
 		public override void UpdateModified(BaseObjectEventArgs eventArgs)
 		{
-				if (eventArgs.Description == BaseObjectEventDescription.OBJECT_MOVED)
+				if (eventArgs.Description == BaseObjectEventDescription.ObjectMoved)
 				{
 					if (source != null)
 					{
@@ -178,7 +178,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			if (props != null)
 			{
 				if (!props.AutoAdjustSourcePos && !props.AutoAdjustTargetPos &&
-					FlagSet.AnyFlagsSet(modification, Modifications.NON_GEOMETRIC))
+					FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties))
 				{
 					return true;
 				}
@@ -286,16 +286,16 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				}
 
 				viewMan.InsertPoly2(this, poly2D, wireProps.LineProps, HatchFillProperties.Empty,
-					V2DObjectBehaviorFlags.Clip |
-					V2DObjectBehaviorFlags.Explode |
-					V2DObjectBehaviorFlags.ShowInOrthogonTopView);
+					V2DObjectBehaviorFlags.AddToSection |
+					V2DObjectBehaviorFlags.Modifiable |
+					V2DObjectBehaviorFlags.AddToTopView);
 			}
 			else
 			{
 				viewMan.InsertPoly3(this, poly, wireProps.LineProps, HatchFillProperties.Empty,
-					V2DObjectBehaviorFlags.Clip |
-					V2DObjectBehaviorFlags.Explode |
-					V2DObjectBehaviorFlags.ShowInOrthogonTopView);
+					V2DObjectBehaviorFlags.AddToSection |
+					V2DObjectBehaviorFlags.Modifiable |
+					V2DObjectBehaviorFlags.AddToTopView);
 			}
 		}
 
@@ -329,9 +329,9 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.SINGULAR: return ResourceHelper.GetString("strWireSingular");
-				case TypeNameCase.PLURAL: return ResourceHelper.GetString("strWirePlural");
-				case TypeNameCase.GENITIVE: return ResourceHelper.GetString("strWireGenitive");
+				case TypeNameCase.Singular: return ResourceHelper.GetString("strWireSingular");
+				case TypeNameCase.Plural: return ResourceHelper.GetString("strWirePlural");
+				case TypeNameCase.Genitive: return ResourceHelper.GetString("strWireGenitive");
 				default: return base.GetTypeName(nameCase);
 			}
 		}
@@ -389,7 +389,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 
 		public bool IsModifiableBy(ReshapeModifications modification)
 		{
-			if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.ROTATE))
+			if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.Move))
 			{
 				return false;
 			}
@@ -431,7 +431,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				// This object uses (poly) as 3D geometry, but must show as a 2-dim object
 				// in top view and section. Therefore AllowedViews is explicitly set to 
 				// TOP_VIEW_ONLY.
-				return AllowedReshapeViews.TOP_VIEW_ONLY;
+				return AllowedReshapeViews.TopView;
 			}
 			set
 			{

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Public;
 using Torvolio.CyMath;
 
 namespace Torvolio.CaltaRa.Elements.Wiring

@@ -112,7 +112,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			resources.ApplyResources(this.numLength, "numLength");
 			this.numLength.MaxValue = 10000D;
 			this.numLength.Name = "numLength";
-			this.numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// WirePropertiesPage
 			// 

@@ -35,9 +35,9 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			// Guards against re-entry while controls are being set, which can fire change events.
-			if (updatingDialogData) return UpdateDialogDataResult.None;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 			WireProperties data = Data as WireProperties;
-			if (data == null) return UpdateDialogDataResult.Error;
+			if (data == null) return UpdateDialogDataResult.DataInvalid;
 		    BaseWire wire    = data.Parent as BaseWire;
 		    updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -59,7 +59,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				// The length and line style are not written back here; the preview edits LineProps
 				// directly.
 				data.WiringType = cboWiringType.SelectedIdentifier;
-				result = UpdateDialogDataResult.Updated;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			updatingDialogData = false;
 			return result;

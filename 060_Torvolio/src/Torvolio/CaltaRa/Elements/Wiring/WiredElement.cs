@@ -223,10 +223,10 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			{
 				// Erasing this element, or removing a child, deletes all its wires; adding a child
 				// rebuilds them.
-				if (eventArgs.Description == BaseObjectEventDescription.RemovedChild ||
-					eventArgs.Description == BaseObjectEventDescription.Erased)
+				if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified ||
+					eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)
 					DeleteWire(null);
-				if (eventArgs.Description == BaseObjectEventDescription.AddedChild)
+				if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
 					UpdateWiring(null);
 			}
 			catch (Exception ex)
@@ -254,8 +254,8 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				{
 					if (eventArgs.Description == BaseObjectEventDescription.Scaled ||
 						eventArgs.Description == BaseObjectEventDescription.Transformed ||
-						eventArgs.Description == BaseObjectEventDescription.TransformedWire ||
-						eventArgs.Description == BaseObjectEventDescription.TransformedChildren)
+						eventArgs.Description == BaseObjectEventDescription.ObjectTransformed ||
+						eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						// This element is taken out of the view manager while its wiring changes
@@ -264,22 +264,22 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 						UpdateWiring(wiredElement);
 						objectDocument.ViewManInsert(this, false);
 					}
-					if (eventArgs.Description == BaseObjectEventDescription.AddedChild)
+					if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						objectDocument.ViewManRemove(this, false);
 						AddWiredElement(wiredElement, false);
 						objectDocument.ViewManInsert(this, false);
 					}
-					if (eventArgs.Description == BaseObjectEventDescription.RemovedChild ||
-						eventArgs.Description == BaseObjectEventDescription.Erased)
+					if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified ||
+						eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						objectDocument.ViewManRemove(this, false);
 						RemoveWiredElement(wiredElement, false);
 						objectDocument.ViewManInsert(this, false);
 					}
-					if (eventArgs.Description == BaseObjectEventDescription.ExchangedReference)
+					if (eventArgs.Description == BaseObjectEventDescription.ASSOCIATED_CHANGED)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						objectDocument.ViewManRemove(this, false);
@@ -419,7 +419,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				RebuildWire(wire, wiredElement);
 				m_wires.Add(wire);
 				// Inserted without undo, so creating a wire never becomes a separate undo step.
-				objectDocument.Insert(wire, objectFoil, Document.UndoMode.NoUndo);
+				objectDocument.Insert(wire, objectFoil, Document.UndoMode.None);
 			}
 		}
 
@@ -457,7 +457,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			{
 				foreach (BaseWire wire in m_wires)
 				{
-					objectDocument.Remove(wire, Document.UndoMode.NoUndo, true, false);
+					objectDocument.Remove(wire, Document.UndoMode.None, true, false);
 				}
 				m_wires.Clear();
 				return;
@@ -466,7 +466,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			int wireIndex = GetWireIndex(targetObject);
 			if (wireIndex >= 0)
 			{
-				objectDocument.Remove(m_wires[wireIndex], Document.UndoMode.NoUndo, true, false);
+				objectDocument.Remove(m_wires[wireIndex], Document.UndoMode.None, true, false);
 				m_wires.RemoveAt(wireIndex);
 			}
 		}

@@ -1,8 +1,4 @@
-using Torvolio.CyCore.Document;
-using Torvolio.CyCore.Math;
-using Torvolio.CyCore.Undo;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Utility;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;

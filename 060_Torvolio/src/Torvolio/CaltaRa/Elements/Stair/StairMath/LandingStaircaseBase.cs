@@ -280,7 +280,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                         // landing sits at the height of all risers so far.
                         nextLanding.mOffsetStart = remaining;
                         nextLanding.mLevelZ = mStepHeight * num;
-                        stair.mCutType = eFlightEndTyp.eHorizCut;
+                        stair.mFlightEndTyp = eFlightEndTyp.eHorizCut;
                     }
                     else
                     {

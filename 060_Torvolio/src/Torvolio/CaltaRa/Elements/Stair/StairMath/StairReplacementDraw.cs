@@ -924,7 +924,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         private static LineProperties GetInvisibleLineProps()
         {
             LineProperties lp = new LineProperties();
-            lp.PenStyle = PenStyle.Dotted;
+            lp.PenStyle = PenStyle.Dot;
             return lp;
         }
 

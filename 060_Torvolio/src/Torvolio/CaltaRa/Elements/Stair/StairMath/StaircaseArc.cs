@@ -408,7 +408,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					// create wood or wall handrail with its settings
 					if (this.mProps.HandrailLeft.Handrail)
 					{
-						solidList.AddRange(this.CreateWoodenHandrailSolids(this.mProps.HandrailLeft, true, this.mProps.HandrailLeft.HandrailHeight));
+						solidList.AddRange(this.CreateRail(this.mProps.HandrailLeft, true, this.mProps.HandrailLeft.HandrailHeight));
 					} // end of handrail creation
 
 					if (this.mProps.HandrailLeft.Staves)
@@ -422,7 +422,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 					if (this.mProps.HandrailLeft.Newel)
 					{
-						SolidCollList postSolidCollList = this.CreatePosts(this.mProps.HandrailLeft);
+						SolidCollList postSolidCollList = this.CreateNewels(this.mProps.HandrailLeft);
 						if (postSolidCollList.Count > 0)
 						{
 							solidList.AddRange(postSolidCollList);
@@ -437,7 +437,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					// create wood or wall handrail with its settings
 					if (this.mProps.HandrailRight.Handrail)
 					{
-						solidList.AddRange(this.CreateWoodenHandrailSolids(this.mProps.HandrailRight, true, this.mProps.HandrailRight.HandrailHeight));
+						solidList.AddRange(this.CreateRail(this.mProps.HandrailRight, true, this.mProps.HandrailRight.HandrailHeight));
 					} // end of handrail creation
 
 					if (this.mProps.HandrailRight.Staves)
@@ -451,7 +451,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
 					if (this.mProps.HandrailRight.Newel)
 					{
-						SolidCollList postSolidCollList = this.CreatePosts(this.mProps.HandrailRight);
+						SolidCollList postSolidCollList = this.CreateNewels(this.mProps.HandrailRight);
 						if (postSolidCollList.Count > 0)
 						{
 							solidList.AddRange(postSolidCollList);

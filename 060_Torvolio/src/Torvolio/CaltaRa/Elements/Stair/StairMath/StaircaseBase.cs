@@ -3,10 +3,7 @@ using System.Text;
 using System.Collections;
 using System.Diagnostics;
 using System.Windows.Forms;
-using Torvolio.CyCatalog.Sections;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Catalog;
-using Torvolio.CyCore.Session;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
@@ -251,7 +248,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				return null;
 			}
 		}
-		internal virtual void SubtractSteps(Solid s1, Solid s2)
+		internal virtual void CutStartAndEnd(Solid s1, Solid s2)
 		{
 		}
 		/// <summary>
@@ -604,7 +601,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						int num8 = StairsBorder2.Elements.Count - 1;
 						if (StairsBorder2.Elements[0].Equals(curveBaseEle))
 						{
-							if (lineFromSpline != null && intersectLineResult != Line2.IntersectLineResult.Outside)
+							if (lineFromSpline != null && intersectLineResult != Line2.IntersectLineResult.Failed)
 							{
 								Vector3List vector3List = new Vector3List();
 								vector3List.Add(new Vector3(vector3.x, vector3.y + num6, 0.0));
@@ -641,7 +638,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 							if (lineFromSpline2 != null)
 							{
 								Vector2 vector4 = new Vector2();
-								if (lineFromSpline2.IntersectLine(line2, vector4) != Line2.IntersectLineResult.Outside)
+								if (lineFromSpline2.IntersectLine(line2, vector4) != Line2.IntersectLineResult.Failed)
 								{
 									Vector3List vector3List2 = new Vector3List();
 									vector3List2.Add(new Vector3(vector4.x, vector4.y + num6, 0.0));
@@ -820,7 +817,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 												Line2 aline = new Line2(vector3.x, 0.0, vector3.x, 1.0);
 												Vector2 vector4 = new Vector2();
 												Line2.IntersectLineResult intersectLineResult = aline.IntersectLine(line, vector4);
-												if (intersectLineResult != Line2.IntersectLineResult.Outside)
+												if (intersectLineResult != Line2.IntersectLineResult.Failed)
 												{
 													double num17 = -Railing.FoodrailThickness;
 													double num18 = -Railing.HandrailThickness;
@@ -869,7 +866,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			Poly2 poly = new Poly2();
 			// The size is halved because CreateRoundedRectangle expects half-widths.
 			size /= 2.0;
-			if (form == eNewelNStaves.elnsRound)
+			if (form == eNewelNStaves.Round)
 			{
 				poly = StaircaseBase.CreateRoundedRectangle(size.x, size.y, 8L);
 			}
@@ -1211,7 +1208,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					else
 					{
 						Vector2 vector3 = new Vector2();
-						if (line2List[j - 1].IntersectLine(line2List[j], vector3) != Line2.IntersectLineResult.Outside)
+						if (line2List[j - 1].IntersectLine(line2List[j], vector3) != Line2.IntersectLineResult.Failed)
 						{
 							vector2List.Add(vector3);
 						}
@@ -1611,7 +1608,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			for (int i = 0; i < poly.Points.Count - 3; i++)
 			{
 				Line2 line = new Line2(poly.Points[i], poly.Points[i + 1]);
-				if (line.IntersectLine(aline, vector10) == Line2.IntersectLineResult.Crossing)
+				if (line.IntersectLine(aline, 0.0, vector10) == Line2.IntersectLineResult.SegmentsIntersect)
 				{
 					return false;
 				}
@@ -2235,7 +2232,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					}
 				}
 				int num14 = poly.Points.Count - 1;
-				if (Modus == eBorderPolyType.eNormal)
+				if (Modus == eBorderPolyType.eSolidFlight)
 				{
 					poly.RemoveDuplicates();
 					if (poly.Points.Count < 3)

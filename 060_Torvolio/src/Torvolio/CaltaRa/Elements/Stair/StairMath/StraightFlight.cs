@@ -30,7 +30,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         public StraightFlight(BaseStairProperties props)
             : base(props)
         {
-            base.cfd = eFlightEndTyp.eHorizCut;
+            base.mFlightEndTyp = eFlightEndTyp.eHorizCut;
         }
 
         private SolidCollList CreateStepAndRailSolids()
@@ -80,15 +80,15 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 mProps.HandrailLeft.WoodenHandrail = false;
                 if (mProps.HandrailLeft.Handrail)
                 {
-                    solidCollList.AddRange(cgc(mProps.HandrailLeft, true, mProps.HandrailLeft.HandrailHeight));
+                    solidCollList.AddRange(CreateRail(mProps.HandrailLeft, true, mProps.HandrailLeft.HandrailHeight));
                 }
                 if (mProps.HandrailLeft.Foodrail)
                 {
-                    solidCollList.AddRange(cgc(mProps.HandrailLeft, false, mProps.HandrailLeft.FoodrailHeight));
+                    solidCollList.AddRange(CreateRail(mProps.HandrailLeft, false, mProps.HandrailLeft.FoodrailHeight));
                 }
                 if (mProps.HandrailLeft.Staves)
                 {
-                    SolidCollList solidCollList2 = cfz(mProps.HandrailLeft);
+                    SolidCollList solidCollList2 = CreateStaves(mProps.HandrailLeft);
                     if (solidCollList2.Count > 0)
                     {
                         solidCollList.AddRange(solidCollList2);
@@ -96,7 +96,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 }
                 if (mProps.HandrailLeft.Newel)
                 {
-                    SolidCollList solidCollList3 = cfx(mProps.HandrailLeft);
+                    SolidCollList solidCollList3 = CreateNewels(mProps.HandrailLeft);
                     if (solidCollList3.Count > 0)
                     {
                         solidCollList.AddRange(solidCollList3);
@@ -108,15 +108,15 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 mProps.HandrailRight.WoodenHandrail = false;
                 if (mProps.HandrailRight.Handrail)
                 {
-                    solidCollList.AddRange(cgc(mProps.HandrailRight, true, mProps.HandrailRight.HandrailHeight));
+                    solidCollList.AddRange(CreateRail(mProps.HandrailRight, true, mProps.HandrailRight.HandrailHeight));
                 }
                 if (mProps.HandrailRight.Foodrail)
                 {
-                    solidCollList.AddRange(cgc(mProps.HandrailRight, false, mProps.HandrailRight.FoodrailHeight));
+                    solidCollList.AddRange(CreateRail(mProps.HandrailRight, false, mProps.HandrailRight.FoodrailHeight));
                 }
                 if (mProps.HandrailRight.Staves)
                 {
-                    SolidCollList solidCollList4 = cfz(mProps.HandrailRight);
+                    SolidCollList solidCollList4 = CreateStaves(mProps.HandrailRight);
                     if (solidCollList4.Count > 0)
                     {
                         solidCollList.AddRange(solidCollList4);
@@ -124,7 +124,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 }
                 if (mProps.HandrailRight.Newel)
                 {
-                    SolidCollList solidCollList5 = cfx(mProps.HandrailRight);
+                    SolidCollList solidCollList5 = CreateNewels(mProps.HandrailRight);
                     if (solidCollList5.Count > 0)
                     {
                         solidCollList.AddRange(solidCollList5);
@@ -218,7 +218,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         /// <summary>
         /// Cuts the given board and wall out of the flight body; a null one is skipped.
         /// </summary>
-        internal override void __n3ac291837ab1c889e7e56c2e(Solid board, Solid wall)
+        internal override void CutStartAndEnd(Solid board, Solid wall)
         {
             if (board != null)
                 mFlightSolid.Difference(board);

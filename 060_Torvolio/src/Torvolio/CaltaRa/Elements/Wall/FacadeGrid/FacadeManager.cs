@@ -4,7 +4,6 @@ using Torvolio.CaltaRa.Elements.Grids;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.REvents;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -179,7 +178,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             #endregion
 
             var facadeLine = GetWallCenterLine(facadeWall, facadeProps.ElementDepth);
-            foreach (var intersection in facadeWall.intersectedWalls)
+            foreach (IntersectionWall intersection in facadeWall.intersectedWalls)
             {
                 BaseWall intersectedWall =
                     Torvolio.CyCore.Application.ActiveDocument.FindBaseObjectByGuid(intersection.WallGuid) as BaseWall;

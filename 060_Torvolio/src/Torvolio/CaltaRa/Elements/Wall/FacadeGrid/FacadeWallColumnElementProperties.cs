@@ -7,7 +7,6 @@ using Torvolio.CyCore.Grids;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CaltaRa.Elements.Profile;
-using Torvolio.CyCore.Plugins;
 using Torvolio.CaltaRa.Elements.Grids;
 using Torvolio.CaltaRa.Materials;
 

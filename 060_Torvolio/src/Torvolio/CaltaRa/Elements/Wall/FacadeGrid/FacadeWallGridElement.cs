@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.Serialization;
-using Torvolio.CyCore.Utilities;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Export;

@@ -4,7 +4,6 @@ using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Grids;
-using Torvolio.CyCore.Undo;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
