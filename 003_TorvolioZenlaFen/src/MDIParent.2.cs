@@ -253,15 +253,15 @@ namespace Torvolio.ZenlaFen
         {
             Appearance appearance2 = new Appearance();
             ToolBase tool;
-            if (buttonDescriptor.ButtonType == ButtonType.StateButton)
+            if (buttonDescriptor.ButtonType == ButtonType.CheckButton)
             {
                 tool = new StateButtonTool(buttonDescriptor.ButtonGuid.ToString());
             }
-            else if (buttonDescriptor.ButtonType == ButtonType.Button)
+            else if (buttonDescriptor.ButtonType == ButtonType.PushButton)
             {
                 tool = new ButtonTool(buttonDescriptor.ButtonGuid.ToString());
             }
-            else if (buttonDescriptor.ButtonType == ButtonType.PopupMenu)
+            else if (buttonDescriptor.ButtonType == ButtonType.PopupButton)
             {
                 tool = new PopupMenuTool(buttonDescriptor.ButtonGuid.ToString());
             }

@@ -456,6 +456,15 @@ namespace Torvolio.ZenlaFen
       }
     }
 
+    /// <summary>
+    /// Form of the core with large images: hands on to the form with the ribbon, without a ribbon
+    /// tab. The window shows the small images only.
+    /// </summary>
+    public void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, System.Windows.Forms.ImageList categoryImages, ToolsData tool, CategoryToolsData.LargeImageDic largeImages = null)
+    {
+      ModificationToolbarAddTool(categoryName, categoryImageIndex, categoryImages, tool, ApplicationRibbonTabs.None, null);
+    }
+
     public void RibbonTabAddTool(
       string              categoryName, 
       int                 categoryImageIndex,

@@ -271,6 +271,36 @@ namespace Torvolio.ZenlaFen
     } //ToolbarAddTool
 
     /// <summary>
+    /// Form of the core with one image: hands on to the form with the image list. The window shows
+    /// the small images only, so the large one is not used.
+    /// </summary>
+    public void ToolbarAddTool(ApplicationToolbars toolBar, Image toolImage, ToolsData toolDescriptor, int position, Image largeImage = null)
+    {
+      ToolbarAddTool(toolBar, new List<Image> { toolImage }, toolDescriptor, position);
+    }
+
+    /// <summary>
+    /// Places the tool in the window menu (views) or the tools menu; a tool already made for a
+    /// toolbar is placed by its key, any other one is made as a menu entry.
+    /// </summary>
+    public void MenuebarAddTool(ApplicationMenubarEntry menubar, Image toolImage, ToolsData toolDescriptor, int position, Image largeImage = null)
+    {
+      string menuKey = menubar == ApplicationMenubarEntry.views ? "WindowMenu" : "Tools";
+      string toolKey = toolDescriptor.ToolID.ToString();
+      if (!toolbarsManager.Tools.Exists(toolKey))
+      {
+        PopupToolAddSubTool(menuKey, toolDescriptor);
+        toolbarsManager.Tools[toolKey].SharedProps.AppearancesSmall.Appearance.Image = toolImage;
+        return;
+      }
+      PopupMenuTool menu = toolbarsManager.Tools[menuKey] as PopupMenuTool;
+      if (menu != null && position >= 0 && position < menu.Tools.Count)
+        menu.Tools.InsertTool(position, toolKey);
+      else if (menu != null)
+        menu.Tools.AddTool(toolKey);
+    }
+
+    /// <summary>
     /// Fuegt vorhandene Werkzeuge in eine Toolbar und einen Ribbon-Reiter ein. 
     /// </summary>
     /// <param name="toolkeys">Liste mit Schluesseln (Parameter Key von class CyCore.PlugIn.CyCommand) der Werkzeuge die hinzugefuegt werden sollen zur Toolbar.</param>
@@ -718,7 +748,7 @@ namespace Torvolio.ZenlaFen
     /// <param name="ribbonTabKey">Ribbon-Tab Menueeintrag-GUID.</param>
     /// <param name="ribbonGroupKey">Ribbon-Group Menueeintrag-GUID.</param>
     /// <exception cref="CyUtil.BaseArgumentException">Falls die GUID leer ist bzw. kein menuText angegeben wurde.</exception>
-    public void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey, string ribbonGroupKey)
+    public void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey = null, string ribbonGroupKey = null)
     {
       if(menuID == Guid.Empty)
         throw new BaseArgumentException("Invalid Guid (Guid is empty).","menuID");

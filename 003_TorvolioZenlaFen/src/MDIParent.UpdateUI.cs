@@ -575,7 +575,7 @@ namespace Torvolio.ZenlaFen
 		/// <param name="ribbonGroupKey"></param>
 		/// <param name="ribbonTab"></param>
 		/// <param name="categoryToolData"></param>
-		public void CategoryAddTools(CategoryToolsData categoryToolData, ApplicationRibbonTabs ribbonTab, string ribbonGroupKey)
+		public void CategoryAddTools(CategoryToolsData categoryToolData, ApplicationRibbonTabs ribbonTab = ApplicationRibbonTabs.None, string ribbonGroupKey = null)
 		{
 			bool suspended = true;
 			try

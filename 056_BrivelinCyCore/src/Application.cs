@@ -991,7 +991,7 @@ namespace Torvolio.CyCore
 		/// <summary>
 		/// Adds a new menu to the plugin menubar.
 		/// </summary>
-		public static void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage)
+		public static void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey = null, string ribbonGroupKey = null)
 		{
 			// An empty menu ID and an empty or null menu text are rejected even without an MDI
 			// parent.
@@ -1007,7 +1007,7 @@ namespace Torvolio.CyCore
 
 			if (_mdiParent != null)
 			{
-				_mdiParent.PlugInMenubarAddMenu(menuID, menuText, menuImage);
+				_mdiParent.PlugInMenubarAddMenu(menuID, menuText, menuImage, ribbonTabKey, ribbonGroupKey);
 			}
 		}
 

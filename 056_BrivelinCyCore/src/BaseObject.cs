@@ -310,6 +310,24 @@ namespace Torvolio.CyCore
 			set { this.name = value; }
 		}
 
+		/// <summary>
+		/// The name with the context that tells the object apart (a foil adds its building and story);
+		/// the plain name by default.
+		/// </summary>
+		public virtual string NameExtended
+		{
+			get { return this.Name; }
+		}
+
+		/// <summary>
+		/// True when the objects of other foils are left out of this object's intersections (a foil
+		/// answers from its properties); false by default.
+		/// </summary>
+		public virtual bool IgnoreOtherFoils
+		{
+			get { return false; }
+		}
+
 		public BaseObjectFlags ObjectFlags
 		{
 			get { return this.objectFlags; }

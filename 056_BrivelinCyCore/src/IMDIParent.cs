@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyGUI;
@@ -71,19 +72,25 @@ namespace Torvolio.CyCore
 
 		void ToolbarAddTool(ApplicationToolbars toolBar, Image toolImage, ToolsData toolDescriptor, int position, Image largeImage = null);
 
+		/// <summary>Adds the tool to the toolbar; the first image is the tool's, the next ones those of its popup sub tools.</summary>
+		void ToolbarAddTool(ApplicationToolbars toolBar, List<Image> toolImages, ToolsData toolDescriptor, int position);
+
 		void ToolbarAddTools(ToolbarToolsData toolbarToolsData);
 
 		void MenuebarAddTool(ApplicationMenubarEntry menubar, Image toolImage, ToolsData toolDescriptor, int position, Image largeImage = null);
 
-		void CategoryAddTools(CategoryToolsData categoryToolData);
+		void CategoryAddTools(CategoryToolsData categoryToolData, ApplicationRibbonTabs ribbonTab = ApplicationRibbonTabs.None, string ribbonGroupKey = null);
 
 		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, CategoryToolsData.LargeImageDic largeImages = null);
+
+		/// <summary>Adds the tool to the category, the category also as a popup menu to the group of the ribbon tab.</summary>
+		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, ApplicationRibbonTabs ribbon, string ribbonGroup);
 
 		void ModificationToolbarSelectCategory(string categoryName);
 
 		void AddPlugInMenuEntry(PlugInMenuEntry menuEntry);
 
-		void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage);
+		void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey = null, string ribbonGroupKey = null);
 
 		void PlugInMenubarAddMenuEntries(Guid menuID, ImageList entryImages, MenuEntryList menuEntryList);
 

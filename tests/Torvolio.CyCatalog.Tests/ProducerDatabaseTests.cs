@@ -2,7 +2,6 @@ using System;
 using System.Globalization;
 using System.IO;
 using System.Linq;
-using System.Threading;
 using Torvolio.CyCatalog.ProducerCatalog;
 using Torvolio.CyGUI.Controls.CatalogTreeView;
 using Xunit;
@@ -22,7 +21,8 @@ namespace Torvolio.CyCatalog.Tests
         [InlineData("fr-FR", 0)]
         public void CategoriesWithACaptionInTheCurrentCultureAreListed(string culture, int count)
         {
-            Thread.CurrentThread.CurrentCulture = new CultureInfo(culture);
+            // the culture the handler reads (under Mono kept apart from the thread's culture)
+            System.Windows.Forms.Application.CurrentCulture = new CultureInfo(culture);
             var handler = new PCCategoriesHandler(Database);
 
             var firstLevel = handler.GetVicaboFirstLevelCategoriesUnFiltered().Cast<PCCategoryInformation>().ToList();

@@ -33,13 +33,15 @@ namespace Torvolio.CyPlugIn
 		/// </summary>
 		CyConfigCategory RegisterConfigCategory(object configCategoryProvider);
 
-		void CategoryAddTools(CategoryToolsData categoryToolsData);
+		void CategoryAddTools(CategoryToolsData categoryToolsData, ApplicationRibbonTabs ribbonTab = ApplicationRibbonTabs.None, string ribbonGroupKey = null);
 
 		void ToolbarAddTools(ToolbarToolsData toolbarToolsData);
 
 		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool);
 
 		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, CategoryToolsData.LargeImageDic largeImages);
+
+		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, ApplicationRibbonTabs ribbon, string ribbonGroup);
 
 		/// <summary>
 		/// Adds the image to the images of the plug-in menu entries and gives its index.
@@ -51,7 +53,7 @@ namespace Torvolio.CyPlugIn
 		/// </summary>
 		void MenuAddEntry(object menuEntry);
 
-		void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage);
+		void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey = null, string ribbonGroupKey = null);
 
 		void PlugInMenubarAddMenuEntries(Guid menuID, ImageList entryImages, MenuEntryList menuEntryList);
 

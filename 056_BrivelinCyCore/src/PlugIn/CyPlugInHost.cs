@@ -289,11 +289,11 @@ namespace Torvolio.CyCore.PlugIn
 			return GlobalConfig.Categories[name, true];
 		}
 
-		public void CategoryAddTools(CategoryToolsData categoryToolsData)
+		public void CategoryAddTools(CategoryToolsData categoryToolsData, ApplicationRibbonTabs ribbonTab = ApplicationRibbonTabs.None, string ribbonGroupKey = null)
 		{
 			if (Application.MDIParent != null)
 			{
-				Application.MDIParent.CategoryAddTools(categoryToolsData);
+				Application.MDIParent.CategoryAddTools(categoryToolsData, ribbonTab, ribbonGroupKey);
 			}
 		}
 
@@ -313,6 +313,14 @@ namespace Torvolio.CyCore.PlugIn
 		public void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, CategoryToolsData.LargeImageDic largeImages)
 		{
 			Application.ModificationToolbarAddTool(categoryName, categoryImageIndex, categoryImages, tool, largeImages);
+		}
+
+		public void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, ApplicationRibbonTabs ribbon, string ribbonGroup)
+		{
+			if (Application.MDIParent != null)
+			{
+				Application.MDIParent.ModificationToolbarAddTool(categoryName, categoryImageIndex, categoryImages, tool, ribbon, ribbonGroup);
+			}
 		}
 
 		public int MenuAddImage(Image image)
@@ -337,9 +345,9 @@ namespace Torvolio.CyCore.PlugIn
 			Application.AddPlugInMenuEntry(entry);
 		}
 
-		public void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage)
+		public void PlugInMenubarAddMenu(Guid menuID, string menuText, Image menuImage, string ribbonTabKey = null, string ribbonGroupKey = null)
 		{
-			Application.PlugInMenubarAddMenu(menuID, menuText, menuImage);
+			Application.PlugInMenubarAddMenu(menuID, menuText, menuImage, ribbonTabKey, ribbonGroupKey);
 		}
 
 		public void PlugInMenubarAddMenuEntries(Guid menuID, ImageList entryImages, MenuEntryList menuEntryList)

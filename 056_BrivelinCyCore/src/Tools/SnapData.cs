@@ -1,5 +1,6 @@
 using System;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu.Public;
@@ -79,6 +80,53 @@ namespace Torvolio.CyCore.Tools
 		/// The index of the face of <see cref="SnapObject3D"/> that was hit.
 		/// </summary>
 		public int SnapObject3DTriangleID { get; set; }
+
+		/// <summary>
+		/// The triangles, in world coordinates, of the face snapped on: the hit triangle of
+		/// <see cref="SnapObject3D"/> and, with a <see cref="SnapPlane"/>, all its other triangles
+		/// that lie in that plane. Null without a scene node or a hit triangle.
+		/// </summary>
+		public Triangle3List GetSnapTriangles3D()
+		{
+			IDisplayList displayList = this.SnapObject3D != null ? this.SnapObject3D.DisplayList : null;
+			if (displayList == null || this.SnapObject3DTriangleID < 0 || this.SnapObject3DTriangleID >= displayList.FaceCount)
+			{
+				return null;
+			}
+
+			Matrix4 toWorld = this.SnapObject3D.WorldTransform != null ? this.SnapObject3D.WorldTransform.Matrix : null;
+			Triangle3List triangles = new Triangle3List();
+			for (int face = 0; face < displayList.FaceCount; face++)
+			{
+				if (face != this.SnapObject3DTriangleID && this.SnapPlane == null)
+				{
+					continue;
+				}
+
+				int v0 = 0, v1 = 0, v2 = 0;
+				displayList.GetFace(face, ref v0, ref v1, ref v2);
+				Vector3 p0 = new Vector3(), p1 = new Vector3(), p2 = new Vector3();
+				displayList.GetVertex(v0, p0);
+				displayList.GetVertex(v1, p1);
+				displayList.GetVertex(v2, p2);
+				if (toWorld != null)
+				{
+					p0.Transform(toWorld);
+					p1.Transform(toWorld);
+					p2.Transform(toWorld);
+				}
+
+				if (face != this.SnapObject3DTriangleID &&
+					!(Util.NearZero(this.SnapPlane.GetDistance(p0)) && Util.NearZero(this.SnapPlane.GetDistance(p1)) && Util.NearZero(this.SnapPlane.GetDistance(p2))))
+				{
+					continue;
+				}
+
+				triangles.Add(new Triangle3(p0, p1, p2));
+			}
+
+			return triangles;
+		}
 
 		/// <summary>
 		/// Orders snap places by their distance from the cursor (nearest first).

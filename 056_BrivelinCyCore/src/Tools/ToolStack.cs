@@ -95,6 +95,12 @@ namespace Torvolio.CyCore.Tools
 			Tool next = this.Peek();
 			if (next != null)
 			{
+				// An object chosen by a nested tool goes to the tool below it.
+				if (result == Tool.Result.Object)
+				{
+					next.ResultingObject = tool.ResultingObject;
+				}
+
 				next.OnDataReceived(result);
 				next.OnActivate();
 				// A point construction tool hands its point to the tool it was started from.

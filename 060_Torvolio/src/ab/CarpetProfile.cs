@@ -431,7 +431,7 @@ namespace ab
                 {
                     lbr = this.mParent.CurveBorderRight.CreateSpline(
                         mProps.FlightpanelThickness, false);
-                    inner = this.mParent.cgg(false, eBorderPolyType.eSolidFlight, lbr, mParent.CurveBorderLeft);
+                    inner = this.mParent.GetBorderPoly(false, eBorderPolyType.eSolidFlight, lbr, mParent.CurveBorderLeft);
 
                     if (inner.Count == 1)
                     {
@@ -460,8 +460,8 @@ namespace ab
                 lbr = this.mParent.CurveBorderRight.CreateSpline(
                     mProps.FlightpanelThickness, false);
 
-                outter = this.mParent.cgg(false, eBorderPolyType.eSolidFlight, lbl, mParent.CurveBorderLeft);
-                inner = this.mParent.cgg(false, eBorderPolyType.eSolidFlight, lbr, mParent.CurveBorderRight);
+                outter = this.mParent.GetBorderPoly(false, eBorderPolyType.eSolidFlight, lbl, mParent.CurveBorderLeft);
+                inner = this.mParent.GetBorderPoly(false, eBorderPolyType.eSolidFlight, lbr, mParent.CurveBorderRight);
 
 
                 Solid ret = new Solid();
@@ -469,7 +469,7 @@ namespace ab
                 Poly3List barrier = new Poly3List();
 
                 Poly3List nTop, nBottom;
-                if (!mParent.cgi(mParent.CurveBorderLeft, mParent.CurveBorderRight, out nTop, out nBottom))
+                if (!mParent.GetStepPolys(mParent.CurveBorderLeft, mParent.CurveBorderRight, out nTop, out nBottom))
                     return null;
 
                 // The borders are passed swapped (outter as inner). The nBottom argument is not

@@ -146,8 +146,8 @@ namespace ae
 
 			// The cross product of the wing plane and the front plane gives the direction of the
 			// hip line between them.
-			Vector3 dirLeft = nLeft * nFront;
-			Vector3 dirRight = nFrontRight * nRight;
+			Vector3 dirLeft = Vector3.CrossProduct(nLeft, nFront);
+			Vector3 dirRight = Vector3.CrossProduct(nFrontRight, nRight);
 
 			Vector2 dirLeft2 = new Vector2( dirLeft.x, dirLeft.y );
 			// This is the angle of the hip line from vertical, and it becomes the wing pitch.

@@ -76,7 +76,7 @@ namespace ae
 		}
 
 		
-		internal override double __n4f77d11fac5f6be3d210f411(double g)
+		internal override double _moveDormerZ(double g)
 		{ return 0.0d;}
 
 

@@ -17,6 +17,9 @@ namespace Torvolio.CyMath.Geo2D
     public Vector2 min;
     public Vector2 max;
 
+    [NonSerialized]
+    private object tag;
+
     #endregion // FIELDS
 
     #region CONSTRUCTORS
@@ -105,6 +108,15 @@ namespace Torvolio.CyMath.Geo2D
     public void CopyValuesFrom(BBox2 source)
     {
       source.CopyValuesTo(this);
+    }
+
+    /// <summary>
+    /// Any object the owner keeps with the box (neither copied nor saved).
+    /// </summary>
+    public object Tag
+    {
+      get { return tag; }
+      set { tag = value; }
     }
 
     public virtual void GetObjectData(SerializationInfo info, StreamingContext context)

@@ -107,7 +107,7 @@ namespace Torvolio.CaltaRa
 					// The offset passed on is the other foil's plane height minus this foil's
 					// plane height. AdjustLevel may overwrite it, but the value is not used
 					// afterwards.
-					double dist = foil.WorkingPlane.PlanePoint.z - this.workingPlane.PlanePoint.z;
+					double dist = foil.WorkingPlane.PlanePoint.z - this.WorkingPlane.PlanePoint.z;
 					AdjustLevel( ref dist );
 				}
 			}
@@ -156,10 +156,10 @@ namespace Torvolio.CaltaRa
 
 			if ( props != null )
 			{
-				this.groupName = props.ObjectName;
+				this.Name = props.ObjectName;
 				// The plane height is absolute and equals the story level plus the foil offset.
 				// Example: story level 3.0 and offset 0.5 give plane z 3.5.
-				this.workingPlane.PlanePoint.z = m_Story.Level + props.Level;
+				this.WorkingPlane.PlanePoint.z = m_Story.Level + props.Level;
 			}
 
 			// When visibility is limited, the foil stays visible only in the listed views. Every
@@ -217,9 +217,9 @@ namespace Torvolio.CaltaRa
 				// Without a story only the group name is shown. With one, for example "Foil
 				// (Building A, Ground)".
 				if ( m_Story == null )
-					return groupName;
+					return Name;
 				else
-					return String.Format( "{0} ({1}, {2})", groupName, m_Story.Building.Props.ObjectName, m_Story.Props.ObjectName);
+					return String.Format( "{0} ({1}, {2})", Name, m_Story.Building.Props.ObjectName, m_Story.Props.ObjectName);
 			}
 		}
 
@@ -692,7 +692,7 @@ namespace Torvolio.CaltaRa
 		private double GetDropLevel( Vector2 point, bool bottom )
 		{
 			// Without a story, the drop level is the foil's own plane height.
-			if ( m_Story == null ) return workingPlane.PlanePoint.z;
+			if ( m_Story == null ) return WorkingPlane.PlanePoint.z;
 
 			return m_Story.LevelAtPos( point, bottom ? StoryLevelType.FinishedFloor : StoryLevelType.FinishedCeiling, false );
 		}

@@ -68,7 +68,7 @@ namespace Torvolio.CaltaRa
 
             // Pages are nested under the parent node when one is given, otherwise added at the top
             // level of the container.
-            CyDialogPageCollection parentNodes = null;
+            CyPageNodeCollection parentNodes = null;
             if (args.ParentPageNode != null)
                 parentNodes = args.ParentPageNode.PageNodes;
             else

@@ -62,7 +62,7 @@ namespace Torvolio.CaltaRa
 
             // Pages go under the given parent node if there is one, otherwise at the top level of
             // the container.
-            CyDialogPageCollection parentNodes = null;
+            CyPageNodeCollection parentNodes = null;
             if (args.ParentPageNode != null)
                 parentNodes = args.ParentPageNode.PageNodes;
             else

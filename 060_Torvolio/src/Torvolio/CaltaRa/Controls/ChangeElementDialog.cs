@@ -24,7 +24,7 @@ namespace Torvolio.CaltaRa.Controls
         {
             Text = text;
 
-            string strValue = Torvolio.CyCore.Application.Settings.Unit.Units[Torvolio.CyCore.CyUnit.ID.Length].GetPresentationValue(length);
+            string strValue = Torvolio.CyCore.Application.Settings.Unit.Units[(int)Torvolio.PrilaZo.UnitType.Length].FormatValue(length, true);
             numLength.Value = length;
 
             lblChangeType.Text = labelText;

@@ -2124,7 +2124,7 @@ namespace Torvolio.CaltaRa.Elements
 		                                                        PredefinedRepresentationType repType, LineProperties lineProps, bool leftHinge,
 		                                                        bool doubleLeaf, bool doubleLineDoor, double lineDistance)
 		{
-			if (repType == PredefinedRepresentationType.None)
+			if (repType == PredefinedRepresentationType.Default)
 			{
 				return;
 			}

@@ -631,10 +631,10 @@ namespace Torvolio.CaltaRa.Elements
             SolidCollList solids = new SolidCollList();
             Poly3 sweepPoly = new Poly3(new Poly3() { Points = { new Vector3(centerLine.p1), new Vector3(centerLine.p2) } });
 
-            SegmentPosition position = segment.IsLastSegment ? SegmentPosition.EndSegment : segment.LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Normal;
+            SegmentPosition position = segment.IsLastSegment ? SegmentPosition.LastInPath : segment.LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Inside;
 
             // Den Pole-Offset für den Füllungsstab bestimmen.
-            double poleS = props.PoleOptions != PoleSettings.NoPoles ? (segment.Pole.Size.x) : 0;
+            double poleS = props.PoleOptions != (PoleSettings)0 ? (segment.Pole.Size.x) : 0;
             double poleWidth = poleS;
             double offsex = poleS;
             double offset2 = 0;

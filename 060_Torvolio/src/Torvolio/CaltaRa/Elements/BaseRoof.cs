@@ -165,11 +165,11 @@ namespace Torvolio.CaltaRa.Elements
 			// Property changes and changes to children are handled by this class itself, so in
 			// those cases the roof is reported as not mutable.
 			if (FlagSet.AnyFlagsSet (modification,
-				  Modifications.ChangeProperties |
-				  Modifications.Changed |
-				  Modifications.ChildAdded |
-				  Modifications.ChildRemoved |
-				  Modifications.ChildsChanged))
+				  Modifications.AssignProperties |
+				  Modifications.Transform |
+				  Modifications.Transform |
+				  Modifications.Transform |
+				  Modifications.Transform))
 				return false;
 			return true;
 		}
@@ -201,18 +201,18 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.LeavePage:
+				case DialogChangeReason.FinishingDialog:
 				{
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
 				}
-				case DialogChangeReason.ControlState:
+				case DialogChangeReason.NonVisualParamChanged:
 				{
 					UpdateVisuObject();
 					break;
 				}
-				case DialogChangeReason.PreviewData:
+				case DialogChangeReason.VisualParamChanged:
 				{
 					break;
 				}
@@ -245,7 +245,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
 				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-				args.PageDialog.PreviewEventHandling = PageEventHandlingType.InstantEvents;
+				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 			}
 			return pages;
 		}
@@ -306,12 +306,11 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.Description)
 			{
-				case BaseObjectEventDescription.Selected:
-				case BaseObjectEventDescription.Unselected:
+				case BaseObjectEventDescription.ObjectUpdated:
 				{
 					break;
 				}
-				case BaseObjectEventDescription.Removing:
+				case BaseObjectEventDescription.ObjectDocRemoved:
 				{
 					// Before removal, each roof window is placed again on its crease and the
 					// solids are recreated, but preview objects skip this.
@@ -345,7 +344,7 @@ namespace Torvolio.CaltaRa.Elements
 				BaseDormer dormer = eventArgs.Sender as BaseDormer;
 				switch (eventArgs.Description)
 				{
-					case BaseObjectEventDescription.Removing:
+					case BaseObjectEventDescription.ObjectDocRemoved:
 					case BaseObjectEventDescription.Transformed:
 					case BaseObjectEventDescription.Moved:
 					case BaseObjectEventDescription.Scaled:

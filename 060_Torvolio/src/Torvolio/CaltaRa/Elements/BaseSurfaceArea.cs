@@ -1148,7 +1148,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             if (!base.IsGroupObject)
             {
-                bool flag = this.objectDocument.DisableAllViewMans(ViewManEnableToggleFlags.NonSnapInformationViewMans);
+                bool flag = this.objectDocument.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                 try
                 {
                     this.objectDocument.ViewManRemove(this, false);

@@ -836,8 +836,8 @@ namespace Torvolio.CaltaRa.Elements
 				BaseWallProperties props = (BaseWallProperties)Props;
 				// This depends on the enum order: every WallType value from Basement to FinWindow
 				// counts.
-				if((props.WallType >= WallType.Basement)
-					&& (props.WallType <= WallType.FinWindow))
+				if((props.WallType >= WallType.Outer)
+					&& (props.WallType <= WallType.Moveable))
 				{
 					return true;
 				}

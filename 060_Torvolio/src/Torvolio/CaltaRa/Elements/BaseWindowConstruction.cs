@@ -162,7 +162,7 @@ namespace Torvolio.CaltaRa.Elements
 						// indifferent change => update material if desired
 						UpdateWindowConstruction(false, eventArgs.EventArgs.UpdateLevel >= 300);
 						break;
-					case DialogChangeReason.VisualHelperChanged:
+					case DialogChangeReason.VisualSubParamChanged:
 						UpdateWindowConstruction(eventArgs.EventArgs.UpdateLevel >= 500, true);
 						break;
 					case DialogChangeReason.TextureTransformed:

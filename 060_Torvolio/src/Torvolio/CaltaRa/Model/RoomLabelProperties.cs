@@ -33,7 +33,7 @@ namespace Torvolio.CaltaRa.Model
         /// Initializes a new instance of the RoomLabelProperties class.
         /// </summary>
         public RoomLabelProperties()
-            : base(typeof(BRoom), UpdatePurpose.None)
+            : base(typeof(BRoom), 0)
 		{
             // The version must match the one GetObjectData writes, so that the serialization
             // constructor reads the label fields back.

@@ -509,7 +509,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
 			// Line widths scale with the total thickness, so the preview looks the same at any
 			// size. Example: a thickness of 0.36 gives a dashed end-line width of 0.09 and a
 			// border width of 0.06.
-			LineProperties lineProperties = new LineProperties(LineStyle.CenterDash);
+			LineProperties lineProperties = new LineProperties(LineStyle.Solid);
 			lineProperties.PenStyle = PenStyle.Solid;
 			lineProperties.Width = (float)num / 4f;
 			LineProperties lineProperties2 = new LineProperties();

@@ -286,7 +286,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 			int matOut = prof.MaterialIndexOutside;
 			foreach (Poly2 contour2D in barContours)
 			{
-				contour2D.Winding = Util.WindingRule.Keep; // Keep Original winding for extrusion direction
+				// Keep Original winding for extrusion direction
 				Poly3 contour3D = contour2D.Raise(Util.AxisType.Y, Plane.planeXZ);
 				Vector3 extVector;
 				if (matIn != matOut)
@@ -526,7 +526,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 			
 			// Return to world coordinates:
 			areaContour.Translate(areaCenter);
-			barContours.Translate(areaCenter);
+			barContours.Translate(areaCenter.x, areaCenter.y);
 			barEdges.Transform(Matrix4.Translation(areaCenter.x, areaCenter.y, 0.0));
 		}
 		#endregion

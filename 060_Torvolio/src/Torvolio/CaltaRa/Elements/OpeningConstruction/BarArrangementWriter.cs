@@ -93,7 +93,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 			string file = ValidateFileExtension(fileName);
 
 			FileChunk chunk_preview = null;
-			View2DControl barEditor = Controls.OpeningConstruction.BarEditorDialog.PreviewControl;
+			View2DControl barEditor = Controls.OpeningConstruction.BarEditorDialog.editView;
 
 			// Create preview chunk object
 			if (((bool)this.WriterOptions["WithPreview"]) && barEditor != null)

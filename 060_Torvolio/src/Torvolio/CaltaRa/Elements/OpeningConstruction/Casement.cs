@@ -58,7 +58,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
         this.nodeRightTop = new RasterNode(parentConstruction.Raster, 1, 1);
       this.nodeLeftOutside = null;
       this.nodeRightOutside = null;
-      this.filling = (Filling) new FillingSolid((ElementBase) this);
+      this.filling = (Filling) new FillingSolid(this);
       this.fittings = new BaseList<FittingBase>();
     }
 
@@ -572,11 +572,11 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
     {
       base.ReconstructReferences(parentConstruction);
       if (this.filling != null)
-        this.filling.ReconstructReferences((ElementBase) this);
+        this.filling.ReconstructReferences(this);
       if (this.fittings == null)
         return;
       foreach (FittingBase fitting in (List<FittingBase>) this.fittings)
-        fitting.ReconstructReferences((ElementBase) this);
+        fitting.ReconstructReferences(this);
     }
 
     public void LoadFittings()
@@ -611,7 +611,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
             frameExtension.Edge2.Extend(1.0, 1.0);
             Line2List clippedLines = poly2_1.CreateClippedLines(frameExtension.Edge2, true);
             if (clippedLines.Count == 1 && clippedLines[0].Length > 0.01)
-              frameExtension.Edge2.CopyValuesFrom((IGeo2D) clippedLines[0]);
+              frameExtension.Edge2.CopyValuesFrom(clippedLines[0]);
           }
         }
       }

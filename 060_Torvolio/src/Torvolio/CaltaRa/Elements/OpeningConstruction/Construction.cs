@@ -152,7 +152,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
             // DefaultBarsProfile read these indices directly.
             this.profiles.Add(new Profile());//default frame profile
             this.profiles.Add(new Profile());//default casement profile
-            this.profiles.Add(BarArrangement.esy());//default bars profile
+            this.profiles.Add(BarArrangement.GetDefaultProfile());//default bars profile
             // The raster and frame are created after the profile list is filled, because the frame
             // receives DefaultFrameProfile, which reads profiles[0].
             this.raster = new Raster(this);
@@ -503,7 +503,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
             //already clipped to our contours, we to not need the orientation anymore.
             var finalPosition = new Vector3(-(0.5 * this.raster.Width), inDepthTranslation, -(0.5 * this.raster.Height) + offsetZ);
             for (int i = lastSolidAdded; i < solids.Count; i++) {
-                _ = solids[i].Translate(finalPosition);
+                solids[i].Translate(finalPosition);
             }
             //Apply final position to casement fittings which are stored separately.
             foreach (Casement casement in this.casements) {
@@ -889,8 +889,8 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
                     // offsets of +0.04 and -0.04.
                     elementFrame.Axis.p1.CopyValuesFrom(this.raster.GetRasterPoint(elementFrame.Node1));
                     elementFrame.Axis.p2.CopyValuesFrom(this.raster.GetRasterPoint(elementFrame.Node2));
-                    _ = elementFrame.Axis.CreateParallel(0.5 * elementFrame.Profile.Width, elementFrame.Edge1);
-                    _ = elementFrame.Axis.CreateParallel(-0.5 * elementFrame.Profile.Width, elementFrame.Edge2);
+                    elementFrame.Axis.CreateParallel(0.5 * elementFrame.Profile.Width, elementFrame.Edge1);
+                    elementFrame.Axis.CreateParallel(-0.5 * elementFrame.Profile.Width, elementFrame.Edge2);
                     var lines = new Line2List(2) { elementFrame.Edge1, elementFrame.Edge2 };//add local references is ok since we copy below
                     Line2List clipped = innerContour.CreateClippedLines(lines, true);
                     // Edges are replaced only when clipping yields exactly two lines. A clipped

@@ -2,6 +2,7 @@ using System;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyMath;
+using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Serialization;
 using Util = Torvolio.PrilaZo.Serialization.Util;

@@ -464,9 +464,9 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
             Poly2 poly2 = CreateOutlinePoly2(0.0, false);
             // Clockwise winding is set before raising the outline into the XZ plane, where it is
             // swept along Y.
-            poly2.Winding = WindingRule.WindingRuleClockwise;
+            poly2.Winding = Util.WindingRule.Clockwise;
 
-            return poly2.Raise(AxisType.AxisTypeY, Plane.planeXZ);
+            return poly2.Raise(Util.AxisType.Y, Plane.planeXZ);
         }
 
         /// <summary>

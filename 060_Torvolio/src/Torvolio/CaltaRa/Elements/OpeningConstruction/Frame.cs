@@ -121,7 +121,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
                     // so a later check does not report it again.
                     if (!par.Handled && par is ParameterFrame)
                     {
-                        this.parent.ShowMessage(string.Format(ResourceHelper.GetString("msgFrameParameterNotApplied"), par.Name));
+                        this.parent.AddErrorMessage(string.Format(ResourceHelper.GetString("msgFrameParameterNotApplied"), par.Name));
                         par.Handled = true; //Avoid displaying message twice.
                     }
                 }
@@ -129,7 +129,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
             if (!this.shape.Contour.IsValid)
             {
                 //Use old shape in case of invalid polygon.
-                this.parent.ShowMessage(ResourceHelper.GetString("msgBadFrameParameter"));
+                this.parent.AddErrorMessage(ResourceHelper.GetString("msgBadFrameParameter"));
                 // The outline is restored in place rather than replaced, so references to this
                 // contour object stay valid.
                 this.shape.Contour.CopyValuesFrom(oldFrameContour);
@@ -144,7 +144,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
                 // when it coincides with the outer contour, which would leave no frame width.
                 if (innerContour == null || !innerContour.IsValid || innerContour.NearEqual(this.shape.Contour))
                 {
-                    this.parent.ShowMessage(ResourceHelper.GetString("msgBadFrameParameter"));
+                    this.parent.AddErrorMessage(ResourceHelper.GetString("msgBadFrameParameter"));
                     this.shape.Contour.CopyValuesFrom(oldFrameContour);
                 }
             }
@@ -153,7 +153,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
                 // Any exception while building the inner contour is logged and treated like an
                 // invalid shape, so the caller never sees it and the old outline is kept.
                 Logging.Log(this, "ApplyParameters", ex, LoggingType.Error);
-                this.parent.ShowMessage(ResourceHelper.GetString("msgBadFrameParameter"));
+                this.parent.AddErrorMessage(ResourceHelper.GetString("msgBadFrameParameter"));
                 this.shape.Contour.CopyValuesFrom(oldFrameContour);
             }
         }

@@ -417,10 +417,10 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 		public bool ChoosableHinge {
 			get {
 				BaseOpening opening = this.Parent as BaseOpening;
-				// The hinge side can be chosen only for a window or a single leaf right-hinged
-				// element, or when there is no opening or contour.
+				// The hinge side can be chosen only for a single leaf element (hinged left or
+				// right), or when there is no opening or contour.
 				if (opening == null || opening.ElementContour == null ||
-					opening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.Window ||
+					opening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.SingleLeafLeftHinge ||
 					opening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.SingleLeafRightHinge) {
 					return true;
 				}

@@ -235,7 +235,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 			if (parameters.ContainsUnhandledRasterParameters()) {
 				foreach (Parameter param in parameters) {
 					if (!param.Handled && param is ParameterRaster) {
-						this.parentConstruction.EmitWarning(
+						this.parentConstruction.AddErrorMessage(
 							string.Format(ResourceHelper.GetString("msgParameterNotApplied"), param.Name));
 						param.Handled = true;
 					}
@@ -386,7 +386,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 
 				// This is the last line or the first line that should change. Warn and return.
 				if (index1 == 0 || index1 >= nFields) {
-					parentConstruction.EmitWarning(ResourceHelper.GetString("msgParameterNotAllowed"));
+					parentConstruction.AddErrorMessage(ResourceHelper.GetString("msgParameterNotAllowed"));
 					param.Handled = true;
 					return;
 				}
@@ -442,7 +442,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 
 				// This is the last line or the first line that should change. Warn and return.
 				if (index1 == 0 || index1 >= nFields || index2 == 0 || index2 >= nFields) {
-					parentConstruction.EmitWarning(ResourceHelper.GetString("msgParameterNotAllowed"));
+					parentConstruction.AddErrorMessage(ResourceHelper.GetString("msgParameterNotAllowed"));
 					param.Handled = true;
 					return;
 				}

@@ -20,12 +20,12 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
 	public class WindowConstructionProperties : OpeningConstructionProperties, ICyDialogPageProvider, ICyDialogDefaultsProvider, ICyDialogPreviewProvider, IAssignableObjectWithOptions
 	{
 		public WindowConstructionProperties()
-			: base(typeof(BaseWindowConstruction), AECCreatorIdentifier.aecCreatorWindowConstruction, true)
+			: base(typeof(BaseWindowConstruction), 0, true)
 		{
 		}
 
 		public WindowConstructionProperties(bool createDefaultConstruction)
-			: base(typeof(BaseWindowConstruction), AECCreatorIdentifier.aecCreatorWindowConstruction,
+			: base(typeof(BaseWindowConstruction), 0,
 				   createDefaultConstruction)
 		{
 		}

@@ -329,12 +329,12 @@ namespace Torvolio.CaltaRa.Elements.Openings
             {
                 var hAlign = other.TextProps.TextData.HAlign;
                 var vAlign = other.TextProps.TextData.VAlign;
-                Document.ViewManRemove(other);
+                Document.ViewManRemove(other, false);
                 other.TextProps.TextData.CopyValuesFrom(TextProps.TextData);
                 other.TextProps.CreateFontObject();
                 other.TextProps.TextData.VAlign = vAlign;
                 other.TextProps.TextData.HAlign = hAlign;
-                Document.ViewManInsert(other);
+                Document.ViewManInsert(other, false);
             }
         }
 

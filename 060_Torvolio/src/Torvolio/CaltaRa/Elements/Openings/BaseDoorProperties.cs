@@ -320,7 +320,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         materials.Add(material);
       }
     }
-    internal override string fuu
+    internal override string DefaultObjectFile
     {
       get
       {
@@ -476,7 +476,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         return AECMaterial.Default;
       }
     }
-    [AssignableProperty(typeof(ResourceHelper), "strFrameTexTransform", AssignablePropertyType.Transform3D)]
+    [AssignableProperty(typeof(ResourceHelper), "strFrameTexTransform", AssignablePropertyType.TextureTransform)]
     public Transform3D FrameTexTransform
     {
       get

@@ -606,7 +606,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 			}
 			// The box is taken once before points move; left and right sides are split by x sign,
 			// so the outline is expected to straddle x = 0.
-			Geo3D.BBox3 box = contour.GetBBox();
+			CyMath.Geo3D.BBox3 box = contour.GetBBox();
 			for (int i = 0; i < contour.PointCount; ++i)
 			{
 				// Depth is measured from the box minimum in y; GetMitreOffset gets the remaining

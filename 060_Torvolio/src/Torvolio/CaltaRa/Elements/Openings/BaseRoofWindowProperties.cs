@@ -65,7 +65,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		
 		#region constructor
 
-		public BaseRoofWindowProperties() : base(typeof(BaseRoofWindow))
+		public BaseRoofWindowProperties() : base(typeof(BaseRoofWindow), 0)
 		{
 			// no additional properties
 		}
@@ -241,7 +241,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 				// update the existing object
 				else
 				{
-					this.previewObj.ApplyDataToObject(this);
+					this.previewObj.ApplyDataToObject(this, null);
 				}
 				
 				// When there is no visualization the old scene stays as it is, so the preview
@@ -615,7 +615,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 				set { this.revealBottomVertical = value; }
 			}
 			
-		internal override string ObjectFileFilter
+		internal override string DefaultObjectFile
 		{
 			get { return string.Format("*\\{0}", ResourceHelper.GetString("filDefaultRoofWindowObject")); }
 		}

@@ -24,7 +24,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		
 		#region constructor
 
-		public BaseWindowProperties() : base(typeof(BaseWindow))
+		public BaseWindowProperties() : base(typeof(BaseWindow), 0)
 		{
 			// no additional properties
 		}
@@ -121,7 +121,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 				// update the existing object
 				else
 				{
-					this.previewObj.ApplyDataToObject(this);
+					this.previewObj.ApplyDataToObject(this, null);
 				}
 
 				// Vorherige Preview-Objekte entfernen

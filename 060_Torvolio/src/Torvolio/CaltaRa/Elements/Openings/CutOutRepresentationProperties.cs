@@ -15,7 +15,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 	{
 		#region constructor
 
-		public CutOutRepresentationProperties() : base(typeof(BaseCutOut))
+		public CutOutRepresentationProperties() : base(typeof(BaseCutOut), 0)
 		{
 			// no additional properties
 		}

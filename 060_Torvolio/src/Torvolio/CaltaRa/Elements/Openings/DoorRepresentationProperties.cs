@@ -193,8 +193,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
         public DoorRepresentationProperties()
             : base(typeof(BaseDoor), 0)
         {
-            base.InnerEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.SolidLine;
-            base.OuterEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.SolidLine;
+            base.InnerEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.Solid;
+            base.OuterEdgeLineProps.LineStyle = Torvolio.CyGUI.Drawing.LineStyle.Solid;
             defaultMeasureLineLength = 0.5;
             MeasureLineLength = defaultMeasureLineLength;
         }

@@ -52,7 +52,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             parentHostFlags = 0;
             // The measure text settings start as a copy of the global dimension settings when
             // those exist. Otherwise they fall back to the stored dialog defaults.
-            MeasureProperties global = (MeasureProperties)Application.BaseProps.FindBaseProperties(typeof(BMeasure));
+            MeasureProperties global = (MeasureProperties)Application.BaseProps.FindBaseProperties(typeof(BMeasure), 0);
             myMeasureTextProps = new TextProperties(typeof(BaseOpening));
 
             if (global != null)
@@ -217,7 +217,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             // settings, the same way the first constructor does it.
             if (myMeasureTextProps == null)
             {
-                MeasureProperties global = (MeasureProperties)Application.BaseProps.FindBaseProperties(typeof(BMeasure));
+                MeasureProperties global = (MeasureProperties)Application.BaseProps.FindBaseProperties(typeof(BMeasure), 0);
                 myMeasureTextProps = new TextProperties(typeof(BaseOpening));
 
                 if (global != null)
@@ -760,7 +760,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
              }
              else
              {
-                MeasureProperties global = (MeasureProperties)Application.BaseProps.FindBaseProperties(typeof(BMeasure));
+                MeasureProperties global = (MeasureProperties)Application.BaseProps.FindBaseProperties(typeof(BMeasure), 0);
                 MeasureTextProps.CopyValuesFrom(global.TextProps);
             }
 
@@ -1009,7 +1009,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             // come from the global dimension settings, when those exist.
             if (oRP.MeasureFlags.HasFlag(MeasureRepresentation.UseMeasureProps))
             {
-                MeasureProperties global = Application.BaseProps.FindBaseProperties(typeof(BMeasure)) as MeasureProperties;
+                MeasureProperties global = Application.BaseProps.FindBaseProperties(typeof(BMeasure), 0) as MeasureProperties;
                 if (global != null)
                 {
                     displayUnit = global.ShowMeasureUnit;

@@ -907,9 +907,9 @@ namespace Torvolio.CaltaRa.Elements.Openings
                 // Rotating 180 degrees about Z points the profile's Y toward the sweep's expected
                 // side.
                 profileOuter.Rotate(Vector3.zeroVector, Vector3.unitZ, Math.PI); //Vector3 is global; Sweep need profile with Y from/to Vectorline, when profile be driven inside of 3D model
-                solidOuter.Sweep(profileOuter, axisOuter, outsideMatID, outsideMatID, outsideMatID);
+                solidOuter.Sweep(profileOuter, axisOuter, outsideMatID, outsideMatID, outsideMatID, outsideMatID);
                 // Places the outer sill at the outer wall face, offset by the rabbet depth.
-                solidOuter.Translate(0.0, (0.5 * opening.ftv - openingProps.RabbetDepth), 0.0);
+                solidOuter.Translate(0.0, (0.5 * opening.ParentDepth - openingProps.RabbetDepth), 0.0);
             }
 
             // Inside
@@ -943,10 +943,10 @@ namespace Torvolio.CaltaRa.Elements.Openings
                 
                 profileInner.Rotate(Vector3.zeroVector, Vector3.unitZ, Math.PI); //Vector3 is global; Sweep need profile with Y from/to Vectorline, when profile be driven inside of the 3D model
 
-                solidInner.Sweep(profileInner, axisInner, insideMatID, insideMatID, insideMatID);
+                solidInner.Sweep(profileInner, axisInner, insideMatID, insideMatID, insideMatID, insideMatID);
                 // Moves the inner sill back across the rabbet, the element thickness, the inner
                 // niche and its own extension.
-                solidInner.Translate(0.0, (0.5 * opening.ftv - openingProps.RabbetDepth - elementContour.ElementThickness - nichtDepth - ((SillData)inside).ExtendDepth), 0.0);
+                solidInner.Translate(0.0, (0.5 * opening.ParentDepth - openingProps.RabbetDepth - elementContour.ElementThickness - nichtDepth - ((SillData)inside).ExtendDepth), 0.0);
             }
 
             // Mitre
@@ -955,7 +955,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             {
                 // Both mitre planes are positioned on this one axis: p1 for the left end and p2
                 // for the right end.
-                axis = Wall.WallMitreInfo.GetAxisWithMitre(openingProps.MitreInfoLeft, openingProps.MitreInfoRight, opening.Width, opening.ftv, openingProps.RabbetDepth);
+                axis = Wall.WallMitreInfo.GetAxisWithMitre(openingProps.MitreInfoLeft, openingProps.MitreInfoRight, opening.Width, opening.ParentDepth, openingProps.RabbetDepth);
             }
 
             // Left
@@ -1070,7 +1070,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             Solid solidToBeCut = new Solid(solid);
             Solid solidA = new Solid();
             Solid solidB = new Solid();
-            solid.Split(cutPlane, solidA, solidB);
+            solid.Split(cutPlane, solidA, solidB, -1);
             solid.Dispose();
             // Only the B side of the split is kept; the A side is discarded.
             solidA.Dispose();

@@ -168,8 +168,8 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                     // The last edge of the last polyline is LastSegment. The last edge of any
                     // other polyline is FirstSegment, because it meets the start of the following
                     // one. Every other edge is Inside. Example with two polylines of 3 points:
-                    // edges (0,0) Inside, (0,1) FirstSegment, (1,0) Inside, (1,1) LastSegment.
-                    SegmentPosition position = i == segmentedPath.Count - 1 && j == poly.PointCount - 2 ? SegmentPosition.LastSegment : j == poly.PointCount - 2 ? SegmentPosition.FirstSegment : SegmentPosition.Inside;
+                    // edges (0,0) Inside, (0,1) LastInRow, (1,0) Inside, (1,1) LastInPath.
+                    SegmentPosition position = i == segmentedPath.Count - 1 && j == poly.PointCount - 2 ? SegmentPosition.LastInPath : j == poly.PointCount - 2 ? SegmentPosition.LastInRow : SegmentPosition.Inside;
                     PathSegment newSegment = AddPathSegment(new Line3(poly.Points[j], poly.Points[j + 1]), j, i, changeSegments, userWidth, position);
                     if (changeSegments)
                     {

@@ -212,7 +212,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
     public static SceneNode LoadNode(byte[] objectData)
     {
-      ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Geometry].FindLoaderByExtension("x.cyg") as ISceneNodeLoader;
+      ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Mesh].FindLoaderByExtension("x.cyg") as ISceneNodeLoader;
 
       SceneNode result = null;
 
@@ -227,7 +227,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
     public ISceneNode LoadPreviewObject(string file)
     {
-      BaseRailingProperties rp = CyApplication.BaseProps.FindBasePropertiesList(typeof(BaseRailing), 0)?.GetTypedObject(typeof(BaseRailingProperties)) as BaseRailingProperties;
+      BaseRailingProperties rp = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseRailing), 0)?.GetTypedObject(typeof(BaseRailingProperties)) as BaseRailingProperties;
 
       if (rp == null)
         rp = new BaseRailingProperties(typeof(BaseRailing), true);

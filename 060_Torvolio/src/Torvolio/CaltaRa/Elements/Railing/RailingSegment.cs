@@ -511,7 +511,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 horizontalPathLine.Extend(0, IsLastSegment ? -Pole.Width : 0);
                 // The extra z offset applies only with a handrail connector, a double frame and a
                 // filling that is not a grid.
-                double offset = withHandrail && _railing.WithConnector && Filling.HorizontalGrid.FrameLayout == FrameLayout.Double &&
+                double offset = withHandrail && _railing.WithConnector && Filling.HorizontalGrid.FrameLayout == FrameType.Frame &&
                     Filling.FillingType!=FillingType.Grid ? _railing.OffsetZ : 0;
                 instances.AddRange(Filling.HorizontalGrid.LoadNodes(
                     offset, horizontalPathLine,
