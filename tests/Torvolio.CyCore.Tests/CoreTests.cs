@@ -47,6 +47,11 @@ namespace Torvolio.CyCore.Tests
         public void Dispose() { }
     }
 
+    public class BrokenPlugIn : ProbePlugIn
+    {
+        public BrokenPlugIn() => throw new InvalidOperationException("broken");
+    }
+
     public class CoreTests
     {
         [Fact]
@@ -59,7 +64,8 @@ namespace Torvolio.CyCore.Tests
             Assert.Equal(0, Application.Version.TrialDaysLeft);
         }
 
-        /// <summary>The plug-in folder's *.dll files are loaded; a plug-in class is created once, other files are skipped.</summary>
+        /// <summary>The plug-in folder's *.dll files are loaded once each; a plug-in class is created, one that fails is
+        /// reported, other files are skipped.</summary>
         [Fact]
         public void PlugInHostLoadsThePlugInsOfItsFolder()
         {
@@ -75,8 +81,8 @@ namespace Torvolio.CyCore.Tests
             try
             {
                 Application.PlugInHost.CollectPlugIns(dir);
+                Assert.EndsWith("BrokenPlugIn): broken", Assert.Single(Application.PlugInHost.LoadErrors));
                 Application.PlugInHost.CollectPlugIns(dir);
-                Assert.Empty(Application.PlugInHost.LoadErrors);
                 PlugInData data = Assert.Single(CyPlugInHost.PlugIns);
                 Assert.Equal("Probe", data.PlugIn.Name);
                 Application.InitializePlugIns();
@@ -124,6 +130,26 @@ namespace Torvolio.CyCore.Tests
             finally
             {
                 File.Delete(writer.ValidateFileExtension(file));
+            }
+        }
+
+        /// <summary>A missing file and a file that is no document load as null with the error kept.</summary>
+        [Theory]
+        [InlineData(false)]
+        [InlineData(true)]
+        public void LoaderRefusesWhatIsNoDocument(bool exists)
+        {
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".tmp");
+            if (exists) File.WriteAllText(file, "no document");
+            try
+            {
+                DocumentLoader loader = new DocumentLoader();
+                Assert.Null(loader.Load(file, new EventHandlerList()));
+                Assert.NotEmpty(loader.BugStack.Exceptions);
+            }
+            finally
+            {
+                File.Delete(file);
             }
         }
     }
