@@ -418,7 +418,7 @@ namespace Torvolio.ZenlaFen
                         Application.Settings.Grid.Enabled = !Application.Settings.Grid.Enabled;
                         // The change is passed through the settings event with the whole settings
                         // object as data.
-                        Application.Settings.Grid.InvokeEvent(DialogDataEventType.UpdateSelectedValuesFromUI, Application.Settings);
+                        Application.Settings.Grid.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["Grid"] as StateButtonTool;
@@ -479,7 +479,7 @@ namespace Torvolio.ZenlaFen
                         // The line width display is toggled like Grid, including the settings
                         // event, and the button state is taken from the new value.
                         Application.Settings.Common.ShowLineWidth = !Application.Settings.Common.ShowLineWidth;
-                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateSelectedValuesFromUI, Application.Settings.Common);
+                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings.Common, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["ShowLineWidth"] as StateButtonTool;
@@ -496,7 +496,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // The guide display is toggled like ShowLineWidth.
                         Application.Settings.Common.ShowGuides = !Application.Settings.Common.ShowGuides;
-                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateSelectedValuesFromUI, Application.Settings.Common);
+                        Application.Settings.Common.InvokeEvent(DialogDataEventType.UpdateDialog, Application.Settings.Common, EventArgs.Empty);
 
                         // set checked state
                         var stateButtonTool = snapToolbar.Tools["ShowGuides"] as StateButtonTool;
@@ -2470,7 +2470,7 @@ namespace Torvolio.ZenlaFen
                                     new ToolPOV(document, spView.ActiveFoil,
                                         ResourceHelper.GetString("strPlacingPOV"),
                                         null,
-                                        Tool.ExclusiveMode.NO_EXCLUSIVE);
+                                        Tool.ExclusiveMode.Nestable);
                                 spView.Document.ToolStack.Push(tmpTool);
                             }
                         }
@@ -2633,7 +2633,7 @@ namespace Torvolio.ZenlaFen
                                 // ReplaceTexture.
                                 Tool tmpTool = new ToolReplaceMaterial(view3DTmp20.Document,
                                     view3DTmp20.ActiveFoil, Torvolio.CyCore.ResourceHelper.GetString("strReplaceMaterial"),
-                                    null, Tool.ExclusiveMode.NO_EXCLUSIVE, false);
+                                    null, Tool.ExclusiveMode.Nestable, false);
                                 view3DTmp20.Document.ToolStack.Push(tmpTool);
                             }
                             else if (buttons == MouseButtons.Right)
@@ -2652,7 +2652,7 @@ namespace Torvolio.ZenlaFen
                                 // true makes the shared replace tool work on textures.
                                 Tool tmpTool = new ToolReplaceMaterial(view3DTmp21.Document,
                                     view3DTmp21.ActiveFoil, ResourceHelper.GetString("strReplaceTexture"),
-                                    null, Tool.ExclusiveMode.NO_EXCLUSIVE, true);
+                                    null, Tool.ExclusiveMode.Nestable, true);
                                 view3DTmp21.Document.ToolStack.Push(tmpTool);
                             }
                             else if (buttons == MouseButtons.Right)
@@ -2670,7 +2670,7 @@ namespace Torvolio.ZenlaFen
                             {
                                 Tool tmpTool = new ToolEditMaterial(view3DTmp22.Document,
                                     view3DTmp22.ActiveFoil, ResourceHelper.GetString("strEditMaterial"),
-                                    null, Tool.ExclusiveMode.NO_EXCLUSIVE);
+                                    null, Tool.ExclusiveMode.Nestable);
                                 view3DTmp22.Document.ToolStack.Push(tmpTool);
                             }
                             else if (buttons == MouseButtons.Right)

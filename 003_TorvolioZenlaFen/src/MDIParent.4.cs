@@ -37,16 +37,16 @@ namespace Torvolio.ZenlaFen
       {
         switch (buttonState)
         {
-          case ToolButtonState.ToolDisabled:
+          case ToolButtonState.Disabled:
             toolbarsManager.Tools[key].SharedProps.Enabled = false; 
             break;
-          case ToolButtonState.ToolEnabled :
+          case ToolButtonState.Enabled :
             toolbarsManager.Tools[key].SharedProps.Enabled = true;
             break;
-          case ToolButtonState.ToolHide:
+          case ToolButtonState.Hidden:
             toolbarsManager.Tools[key].SharedProps.Visible = false;
             break;
-          case ToolButtonState.ToolShow:
+          case ToolButtonState.Visible:
             toolbarsManager.Tools[key].SharedProps.Visible = true;
             break;
         }

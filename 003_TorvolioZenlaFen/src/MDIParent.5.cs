@@ -717,13 +717,13 @@ namespace Torvolio.ZenlaFen
 
             try
             {
-                if (clickHandler is ToolClickEventHandler)
+                if (clickHandler is Torvolio.CyCore.PlugIn.ToolClickEventHandler)
                 {
                     // Only left clicks make the tool's objects visible first.
                     if (tool != null)
                         tool.EnsureObjectVisibility(view);
 
-                    var toolClickHandler = clickHandler as ToolClickEventHandler;
+                    var toolClickHandler = clickHandler as Torvolio.CyCore.PlugIn.ToolClickEventHandler;
                     // With UseIdAsParentId set, the tool's own ToolID is passed instead of the
                     // clicked id.
                     toolClickHandler(view, tool != null && tool.UseIdAsParentId ? tool.ToolID : id);

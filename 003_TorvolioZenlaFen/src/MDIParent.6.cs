@@ -200,7 +200,7 @@ namespace Torvolio.ZenlaFen
                 toolbarsManager.Tools.Add(tool);
                 syncInfo.Add(new KeyValuePair<ToolBase, MenuEntry>(tool, entry));
             }
-            else if (entry.MenuEntryType == MenuEntry.EntryType.StateButton)
+            else if (entry.MenuEntryType == MenuEntry.EntryType.Check)
             {
                 var sbTool = new StateButtonTool(entry.EntryID.ToString());
                 if (entry.DocumentRelated)
@@ -218,7 +218,7 @@ namespace Torvolio.ZenlaFen
                 toolbarsManager.Tools.Add(tool);
                 syncInfo.Add(new KeyValuePair<ToolBase, MenuEntry>(tool, entry));
             }
-            else if (entry.MenuEntryType == MenuEntry.EntryType.PopUp)
+            else if (entry.MenuEntryType == MenuEntry.EntryType.Popup)
             {
                 var puTool = new PopupMenuTool(entry.EntryID.ToString())
                 {

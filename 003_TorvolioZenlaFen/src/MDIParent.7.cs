@@ -78,7 +78,7 @@ namespace Torvolio.ZenlaFen
                     // Config paths are relative to the parent of the startup folder: startup
                     // "C:\App\bin" and Path "Docs\a.pdf" give "C:\App\Docs\a.pdf". An absolute
                     // Path is kept as is.
-                    var basepath = Path.GetDirectoryName(Application.StartupPath);
+                    var basepath = Path.GetDirectoryName(System.Windows.Forms.Application.StartupPath);
 
                     basepath = Path.Combine(basepath, path);
 

@@ -21,6 +21,7 @@ namespace Torvolio.ZenlaFen
     using Torvolio.CyCore;
     using Torvolio.CyCore.PlugIn;
     using Torvolio.CyCore.Collections;
+    using Torvolio.CyCore.ViewVisibilityTemplates;
     using Torvolio.CyGUI;
     using Torvolio.CyVisu;
     using System.Drawing;

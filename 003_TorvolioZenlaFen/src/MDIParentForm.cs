@@ -43,7 +43,9 @@ namespace Torvolio.ZenlaFen
             Application.InitializePlugIns();
 
             ConfigureTabbedMdi();
-            Application.ReadGlobalDefaults();
+            Application.ReadGlobalDefaults_1();
+            Application.AddPluginSettings();
+            Application.ReadGlobalDefaults_2();
             IOManager.UpdateSupportedFileTypes();
 
             ApplyCatalogPaths();
@@ -314,7 +316,7 @@ namespace Torvolio.ZenlaFen
         /// </summary>
         private void HandleDragOver(object sender, DragEventArgs e)
         {
-            string fileName = Util.GetDragDropFileName(e.Data);
+            string fileName = ViewMapGeo.GetDragDropFileName(e.Data);
             try
             {
                 // The copy cursor is shown only for files the document handler accepts. If the lookup

@@ -1136,6 +1136,21 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// Lets the loaded plug-ins that show something at start (<see cref="IStartupPlugIn.ShowOnStartup"/>) show it.
+		/// </summary>
+		public static void ShowStartupPlugIns()
+		{
+			foreach (PlugInData data in CyPlugInHost.PlugIns.ToArray())
+			{
+				IStartupPlugIn startupPlugIn = data.PlugIn as IStartupPlugIn;
+				if (startupPlugIn != null && startupPlugIn.ShowOnStartup)
+				{
+					startupPlugIn.OnStartup();
+				}
+			}
+		}
+
+		/// <summary>
 		/// Send the ApplicationClosing notification to all registered plugins
 		/// </summary>
 		/// <param name="e"></param>

@@ -97,9 +97,13 @@ namespace Torvolio.CyCore
 		/// <summary>
 		/// Whether the element's scene node is shown transparent.
 		/// </summary>
+		[NonSerialized]
+		private bool transparentVisualization;
+
 		public virtual bool TransparentVisualization
 		{
-			get { return false; }
+			get { return this.transparentVisualization; }
+			set { this.transparentVisualization = value; }
 		}
 
 		/// <summary>

@@ -108,6 +108,20 @@ namespace Torvolio.CyCore
 
 		#endregion
 
+		/// <summary>
+		/// Raised once the references of all objects of the loaded document are rebuilt.
+		/// </summary>
+		public event EventHandler ReconstructedReferences;
+
+		internal void FireReconstructedReferencesEvent(EventArgs eventArgs)
+		{
+			EventHandler handler = this.ReconstructedReferences;
+			if (handler != null)
+			{
+				handler(this, eventArgs);
+			}
+		}
+
 		#region methods
 
 		public override void AddBaseObject(BaseObject baseObject)

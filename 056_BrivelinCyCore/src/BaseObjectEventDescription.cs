@@ -42,5 +42,9 @@ namespace Torvolio.CyCore
 		ObjectFinalizedUpdate,
 		ObjectMaterialDropped,
 		ObjectUndoMaterialDropped,
+		/// <summary>Mutator targets are rebuilt because a mutator cut them.</summary>
+		Mutate,
+		/// <summary>Mutator targets are updated because a property of their mutator changed.</summary>
+		AutoUpdateProperty,
 	}
 }

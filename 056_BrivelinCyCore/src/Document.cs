@@ -376,6 +376,13 @@ namespace Torvolio.CyCore
 
 		#endregion ActiveFoilChanged
 
+		/// <summary>
+		/// Raised by a 2D view (the sender, a ViewMap2D) when the user asks to change the order its
+		/// foils are printed in.
+		/// </summary>
+		public event EventHandler ChangePrintingSequence;
+
+
 		#region ReconstructedReferences
 
 		/// <summary>
@@ -3611,6 +3618,51 @@ namespace Torvolio.CyCore
 				}
 			}
 
+		/// <summary>
+		/// Gives the object a new shape (its old and new defining geometry in the reshape data), as
+		/// ResizeObject does for a resize: foils updated around it, an undo entry when asked.
+		/// </summary>
+		public void ReshapeObject(BaseObject theObject, BaseObjectEventDataReshaped reshapeData, bool createUndoEntry = true)
+			{
+			bool viewMansAreDisabled = this.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+
+			try
+				{
+				BaseObjectCollList objects = new BaseObjectCollList(1);
+				objects.Add(theObject);
+				BFoil foil = theObject.Foil;
+
+				if (createUndoEntry)
+					{
+					this.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, ResourceHelper.GetString("CyCore.Transform.UndoText"), reshapeData);
+					}
+
+				FoilUpdateResult initializeResult = foil != null ? foil.InitializeReshape(objects, createUndoEntry ? UndoMode.CreateItem : UndoMode.None) : null;
+
+				theObject.Reshape(reshapeData, false);
+
+				if (foil != null)
+					{
+					foil.Modified = true;
+					foil.FinalizeReshape(objects, BaseObjectEventDescription.Reshaped, reshapeData, initializeResult);
+					}
+
+				this.FireObjectsChangedEvent(new ChangeObjectsEventArgs(this, objects));
+
+				if (createUndoEntry)
+					{
+					this.DocUndoManager.CloseEntry();
+					}
+				}
+			finally
+				{
+				if (viewMansAreDisabled)
+				{
+				this.EnableAllViewMans(true);
+				}
+				}
+			}
+
 		public void RotateObject(BaseObject theObject, Vector3 center, Vector3 axis, double angle, bool createUndoEntry)
 			{
 			BaseObjectCollList objects = new BaseObjectCollList(1);
@@ -4295,6 +4347,63 @@ namespace Torvolio.CyCore
 				{
 				this.EnableAllViewMans(true);
 				}
+				}
+			}
+
+		/// <summary>
+		/// First half of a mutation update bracket that FinalizeMutationUpdate closes: the objects a
+		/// mutator cuts are rebuilt between the two calls. Like InitializeUpdate it returns the
+		/// distinct foils of the objects, its Tag telling whether this call disabled the view
+		/// managers and each foil's Tag holding that foil's FoilUpdateResult, whose UpdateReason is
+		/// the given reason. No undo entry is opened: mutations follow from the mutator's state.
+		/// </summary>
+		public virtual BaseObjectCollList InitializeMutationUpdate(BaseObjectCollList objects, BaseObjectEventDescription reason)
+			{
+			BaseObjectCollList involvedFoils = new BaseObjectCollList();
+			foreach (BaseObject baseObject in objects)
+				{
+				if (baseObject.Foil != null && !involvedFoils.Contains(baseObject.Foil))
+				{
+				involvedFoils.Add(baseObject.Foil);
+				}
+				}
+
+			involvedFoils.Tag = this.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+
+			foreach (BaseObject baseObjectInFoil in involvedFoils)
+				{
+				BFoil foil = baseObjectInFoil as BFoil;
+				if (foil != null)
+				{
+				FoilUpdateResult result = foil.InitializeMutationUpdate(objects);
+				if (result != null)
+					{
+					result.UpdateReason = reason;
+					}
+				foil.Tag = result;
+				}
+				}
+
+			return involvedFoils;
+			}
+
+		/// <summary>
+		/// Closes the bracket of InitializeMutationUpdate, the foils in reverse order.
+		/// </summary>
+		public virtual void FinalizeMutationUpdate(BaseObjectCollList objects, BaseObjectCollList initializeResult)
+			{
+			for (int foilIndex = initializeResult.Count - 1; foilIndex >= 0; foilIndex--)
+				{
+				BFoil foil = initializeResult[foilIndex] as BFoil;
+				if (foil != null && foil.Tag is FoilUpdateResult)
+				{
+				foil.FinalizeMutationUpdate(objects, (FoilUpdateResult)foil.Tag);
+				}
+				}
+
+			if (initializeResult.Tag is bool && (bool)initializeResult.Tag)
+				{
+				this.EnableAllViewMans(true);
 				}
 			}
 

@@ -12,7 +12,7 @@ namespace Torvolio.CyCore
 	public class FoilUpdateResult : ICloneable, ISerializable
 	{
 		private bool enableAllViewMans;
-		private ViewUpdateReason updateReason;
+		private BaseObjectEventDescription updateReason;
 		private int count;
 		[NonSerialized]
 		private object tag;
@@ -20,7 +20,7 @@ namespace Torvolio.CyCore
 		public FoilUpdateResult(bool enableAllViewMans, int count)
 		{
 			this.enableAllViewMans = enableAllViewMans;
-			this.updateReason = ViewUpdateReason.Normal;
+			this.updateReason = BaseObjectEventDescription.None;
 			this.count = count;
 		}
 
@@ -35,7 +35,7 @@ namespace Torvolio.CyCore
 		protected FoilUpdateResult(SerializationInfo info, StreamingContext context)
 		{
 			this.enableAllViewMans = info.GetBoolean("enableAllViewMans");
-			this.updateReason = (ViewUpdateReason)info.GetValue("updateReason", typeof(ViewUpdateReason));
+			this.updateReason = (BaseObjectEventDescription)info.GetValue("updateReason", typeof(BaseObjectEventDescription));
 			this.count = info.GetInt32("count");
 		}
 
@@ -48,7 +48,11 @@ namespace Torvolio.CyCore
 			set { this.enableAllViewMans = value; }
 		}
 
-		public ViewUpdateReason UpdateReason
+		/// <summary>
+		/// Why the objects are updated; Document.InitializeMutationUpdate sets it, so a foil can
+		/// tell a mutation from other updates when it finalizes.
+		/// </summary>
+		public BaseObjectEventDescription UpdateReason
 		{
 			get { return this.updateReason; }
 			set { this.updateReason = value; }

@@ -8,5 +8,11 @@ namespace Torvolio.CyCore
 	public interface IMeasureIntersectionLinesProvider
 	{
 		Line3List MeasureIntersectionLines { get; }
+
+		/// <summary>
+		/// Whether the object holds other objects (a wall with its openings): a measure line that
+		/// crosses none of its lines still runs through it.
+		/// </summary>
+		bool IsObjectContainer { get; }
 	}
 }

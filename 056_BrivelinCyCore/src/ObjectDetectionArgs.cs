@@ -19,6 +19,8 @@ namespace Torvolio.CyCore
 		public const int HitRadiusPixels = 4;
 
 		private readonly TypeList includeTypes;
+		private readonly TypeList ignoreTypes = new TypeList();
+		private readonly BaseObjectCollList includeFoils = new BaseObjectCollList();
 		private readonly Vector3 hitPosition;
 		private readonly List<ISceneNode> pickedNodes;
 
@@ -33,6 +35,7 @@ namespace Torvolio.CyCore
 			this.hitPosition = new Vector3();
 			this.pickedNodes = new List<ISceneNode>();
 			this.HitRadius = HitRadiusPixels;
+			this.CheckBaseTypes = true;
 		}
 
 		/// <summary>
@@ -41,6 +44,39 @@ namespace Torvolio.CyCore
 		public TypeList IncludeTypes
 		{
 			get { return this.includeTypes; }
+		}
+
+		/// <summary>
+		/// Kinds of objects the search never hits (a kind includes its subclasses).
+		/// </summary>
+		public TypeList IgnoreTypes
+		{
+			get { return this.ignoreTypes; }
+		}
+
+		/// <summary>
+		/// The foils the objects must lie on (besides <see cref="ActiveFoil"/>); empty for any foil.
+		/// </summary>
+		public BaseObjectCollList IncludeFoils
+		{
+			get { return this.includeFoils; }
+		}
+
+		/// <summary>
+		/// Whether objects of kinds derived from the <see cref="IncludeTypes"/> match too (the
+		/// default); false: only objects of exactly those kinds.
+		/// </summary>
+		public bool CheckBaseTypes { get; set; }
+
+		/// <summary>
+		/// Empties the kinds searched for and ignored, the foils and the picked nodes.
+		/// </summary>
+		public void Reset()
+		{
+			this.includeTypes.Clear();
+			this.ignoreTypes.Clear();
+			this.includeFoils.Clear();
+			this.pickedNodes.Clear();
 		}
 
 		/// <summary>
@@ -86,15 +122,28 @@ namespace Torvolio.CyCore
 				return false;
 			}
 
+			if (this.includeFoils.Count > 0 && !this.includeFoils.Contains(baseObject.Foil))
+			{
+				return false;
+			}
+
+			Type objectType = baseObject.GetType();
+			foreach (Type type in this.ignoreTypes)
+			{
+				if (type != null && type.IsAssignableFrom(objectType))
+				{
+					return false;
+				}
+			}
+
 			if (this.includeTypes.Count == 0)
 			{
 				return true;
 			}
 
-			Type objectType = baseObject.GetType();
 			foreach (Type type in this.includeTypes)
 			{
-				if (type != null && type.IsAssignableFrom(objectType))
+				if (type != null && (this.CheckBaseTypes ? type.IsAssignableFrom(objectType) : type == objectType))
 				{
 					return true;
 				}

@@ -170,6 +170,17 @@ namespace Torvolio.CyCore
 
 
 		/// <summary>
+		/// The foils in the order they are printed when <see cref="UsePrintingSequence"/> is set
+		/// (null: the view's own order).
+		/// </summary>
+		public List<BFoil> PrintFoilSequence { get; set; }
+
+		/// <summary>
+		/// Whether printing follows <see cref="PrintFoilSequence"/>.
+		/// </summary>
+		public bool UsePrintingSequence { get; set; }
+
+		/// <summary>
 		/// Gets and sets the view's scale.
 		/// </summary>
 		public Double Scale
@@ -2215,6 +2226,25 @@ namespace Torvolio.CyCore
 			InsertPoly3Ex(baseObject, poly, lineProps, fillProps,
 					objectBehaviorFlags, baseObject.DrawingPriority);
 		} // InsertPoly3Ex
+
+
+		/// <summary>
+		/// Inserts each polygon of the list (in world coordinates) as InsertPoly3Ex does.
+		/// </summary>
+		public virtual void InsertPoly3ExList(BaseObject baseObject, Poly3ExList polys,
+				LineProperties lineProps, FillProperties fillProps,
+				V2DObjectBehaviorFlags objectBehaviorFlags)
+		{
+			if (polys == null)
+			{
+				return;
+			}
+
+			foreach (Poly3Ex poly in polys)
+			{
+				InsertPoly3Ex(baseObject, poly, lineProps, fillProps, objectBehaviorFlags);
+			}
+		} // InsertPoly3ExList
 
 
 		/// <summary>

@@ -443,6 +443,7 @@ namespace Torvolio.CyCore
 			}
 			return this.coordTrans.ViewManCtoDC(new Vector2(ocPoint.x, ocPoint.y));
 		}
+
 		public override void UpdateView(ViewUpdateReason reason, IViewMap viewMap)
 		{
 			Control control = this.control_;
@@ -3000,6 +3001,15 @@ namespace Torvolio.CyCore
 				this.clipBoxInTransition = null;
 			}
 		}
+		/// <summary>
+		/// The length in the view manager's (drawing) coordinates that one screen pixel spans at
+		/// the view's current zoom.
+		/// </summary>
+		public virtual double GetDistancePerPixel()
+		{
+			return this.DCtoViewManC(new Point(0, 0)).GetDistanceTo(this.DCtoViewManC(new Point(1, 0)));
+		}
+
 		public virtual Vector2 DCtoViewManC(Point pixPoint)
 		{
 			return coordTrans.DCtoViewManC(pixPoint);

@@ -2423,5 +2423,110 @@ namespace Torvolio.CyCore
 				viewForm.Invalidate();
 			}
 		}
+
+		/// <summary>
+		/// Splits the line into a polyline of pieces of segmentLength (measured along the line).
+		/// With keepSegmentLength the pieces have that length and the last one is shorter;
+		/// otherwise the line is divided into equal pieces no longer than segmentLength. With
+		/// followSurface each point is put onto the highest of the surface nodes below or above
+		/// it (a vertical ray; without nodes the scene of the 3D view map is searched, leaving out
+		/// ignoreNode); a point that finds no surface keeps the height of the line when
+		/// keepHeightWithoutHit, else it is left out. The end point of the line is the last point
+		/// when includeEndPoint.
+		/// </summary>
+		public static Poly3 CreateSegments(IViewMap viewMap, Line3 line, Document document, double segmentLength,
+			ISceneNode ignoreNode, bool followSurface, SceneNodeList surfaceNodes, bool keepHeightWithoutHit,
+			bool keepSegmentLength, bool includeEndPoint)
+		{
+			Poly3 result = new Poly3();
+			double length = line.Length;
+
+			// the distances along the line of the points
+			List<double> distances = new List<double>();
+			if (segmentLength <= 0.0 || length <= segmentLength)
+			{
+				distances.Add(0.0);
+			}
+			else if (keepSegmentLength)
+			{
+				for (double d = 0.0; d < length - Util.Epsilon; d += segmentLength)
+				{
+					distances.Add(d);
+				}
+			}
+			else
+			{
+				int count = (int)Math.Ceiling(length / segmentLength - Util.Epsilon);
+				for (int i = 0; i < count; i++)
+				{
+					distances.Add(length * i / count);
+				}
+			}
+			if (includeEndPoint)
+			{
+				distances.Add(length);
+			}
+
+			ISceneGraph scene = (surfaceNodes == null && viewMap is ViewMap3D) ? ((ViewMap3D)viewMap).SceneGraph : null;
+			double top = Math.Max(line.p1.z, line.p2.z) + 10000.0;
+			foreach (double distance in distances)
+			{
+				Vector3 point = length > 0.0 ? line.p1 + (line.p2 - line.p1) * (distance / length) : new Vector3(line.p1);
+				if (followSurface)
+				{
+					double surfaceHeight;
+					if (GetSurfaceHeight(point.x, point.y, top, surfaceNodes, scene, ignoreNode, out surfaceHeight))
+					{
+						point.z = surfaceHeight;
+					}
+					else if (!keepHeightWithoutHit)
+					{
+						continue;
+					}
+				}
+				result.Points.Add(point);
+			}
+			return result;
+		}
+
+		/// <summary>
+		/// The height of the highest hit of a vertical ray from the given height down on the
+		/// nodes (or, without nodes, on the scene).
+		/// </summary>
+		private static bool GetSurfaceHeight(double x, double y, double top, SceneNodeList surfaceNodes,
+			ISceneGraph scene, ISceneNode ignoreNode, out double height)
+		{
+			height = double.MinValue;
+			bool hit = false;
+			int face;
+			if (surfaceNodes != null)
+			{
+				foreach (ISceneNode node in surfaceNodes)
+				{
+					if (node == null || node == ignoreNode)
+					{
+						continue;
+					}
+					Ray ray = new Ray(new Vector3(x, y, top), new Vector3(0.0, 0.0, -1.0));
+					ISceneNode hitNode = null;
+					if (node.GetRayIntersection(ray, ref hitNode, new Vector3(), null, null, out face) && ray.length < double.MaxValue)
+					{
+						height = Math.Max(height, top - ray.length);
+						hit = true;
+					}
+				}
+			}
+			else if (scene != null)
+			{
+				Ray ray = new Ray(new Vector3(x, y, top), new Vector3(0.0, 0.0, -1.0));
+				ISceneNode hitNode = null;
+				if (scene.GetRayIntersection(ray, ignoreNode, ref hitNode, new Vector3(), null, null, out face) && ray.length < double.MaxValue)
+				{
+					height = top - ray.length;
+					hit = true;
+				}
+			}
+			return hit;
+		}
     }
 }

@@ -1861,7 +1861,7 @@ namespace Torvolio.CyCore
         /// </summary>
         /// <param name="dataObject"></param>
         /// <returns></returns>
-        protected static string GetDragDropFileName(IDataObject dataObject)
+        public static string GetDragDropFileName(IDataObject dataObject)
         {
             if (dataObject == null)
                 return null;

@@ -588,6 +588,14 @@ namespace Torvolio.CyMath
 
     #region STATIC METHODS
 
+    /// <summary>
+    /// Whether v lies at the same x and y (within Util.Epsilon), whatever its z.
+    /// </summary>
+    public bool NearEqualInXy(Vector3 v)
+    {
+      return (object)v != null && Util.NearEqual(this.x, v.x) && Util.NearEqual(this.y, v.y);
+    }
+
     public static bool NearEqual(Vector3 a, Vector3 b)
     {
       return NearEqual(a, b, Util.Epsilon);

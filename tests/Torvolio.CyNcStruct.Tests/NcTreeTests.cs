@@ -76,3 +76,26 @@ public class NcTreeTests
         Assert.Same(tree, cut.GetParentTree());
     }
 }
+
+public class BeamNodeTests
+{
+    // A 4 m beam of 0.2 x 0.1 with its axis on the top middle of the section, sawn at x = 3 by
+    // a plane square to it or tilted 45 degrees about y (the saw gives the end an allowance first).
+    [Theory]
+    [InlineData(0.0, 3.0, 0.06)]
+    [InlineData(1.0, 3.1, 0.061)]
+    public void ASawOnABeamNodeCutsOffTheEndNearTheReferencePoint(double nz, double maxX, double volume)
+    {
+        NcTree tree = new NcTree();
+        NcNode beam = tree.Root.CreateBeamNode(true, "B", new Vector3(0, 0, 0), new Vector3(4, 0, 0), eAxisPosture.eTopMiddle, 0.2, 0.1, 1);
+        Torvolio.CyMath.PlanePN plane = new Torvolio.CyMath.PlanePN(new Vector3(3, 0, 0), new Vector3(1, 0, nz));
+        Assert.NotNull(Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(beam, new Vector3(3.5, 0, 0), plane, null, 0.0, false));
+        SolidObjCollection solids = tree.CreateSolids(null);
+        Vector3 min = new Vector3(), max = new Vector3();
+        solids[0].mCySolid.GetBounds(min, max);
+        Assert.Equal(0.0, min.x, 6);
+        Assert.Equal(maxX, max.x, 6);
+        Assert.Equal(0.0, max.z, 6);
+        Assert.Equal(volume, solids[0].mCySolid.Volume(), 6);
+    }
+}

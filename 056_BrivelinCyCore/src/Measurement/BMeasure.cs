@@ -54,6 +54,20 @@ namespace Torvolio.CyCore.Measurement
 		private readonly int anchorObject1Index;
 		private readonly int anchorObject2Index;
 		private bool disposed;
+		/// <summary>
+		/// The multi measure whose chain this is; null for a measure of its own.
+		/// </summary>
+		private BMeasureMulti parentMeasure;
+		private readonly MultiMeasureDisplayOptions displayOption;
+		/// <summary>
+		/// The measured points of the chain of a multi measure (its points are these, moved onto
+		/// the measured line); guide lines run from them to the dimension line.
+		/// </summary>
+		private Vector3List arrowBasePoints;
+		[NonSerialized]
+		private bool insertionBeforeUpdate;
+		[NonSerialized]
+		private ViewMan2D linesViewMan;
 
 		protected static readonly FillProperties fillProps = new FillProperties(FillStyle.Solid, Color.Black);
 
@@ -221,6 +235,105 @@ namespace Torvolio.CyCore.Measurement
 		}
 
 		/// <summary>
+		/// A chain of a multi measure from p1 to p2 that measures the ends of the given lines (moved
+		/// onto the line p1-p2).
+		/// </summary>
+		/// <param name="doc">The document containing this object.</param>
+		/// <param name="view">The view the measure is made for.</param>
+		/// <param name="p1">Start-point of the measurement.</param>
+		/// <param name="p2">End-point of the measurement.</param>
+		/// <param name="measuredLines">The lines whose ends the chain measures.</param>
+		/// <param name="distance">Distance of the dimension line from p1-p2.</param>
+		/// <param name="onLeftSide">Is the dimension line on the left side of p1-p2?</param>
+		/// <param name="type">Type of the measure</param>
+		/// <param name="properties">Properties for the measure.</param>
+		/// <param name="parentMeasure">The multi measure the chain belongs to.</param>
+		/// <param name="displayOption">Which chain of the multi measure this is.</param>
+		public BMeasure(Document doc, IView view, Vector3 p1, Vector3 p2, Line3List measuredLines, double distance, bool onLeftSide,
+			MeasureType type, MeasureProperties properties, BMeasureMulti parentMeasure, MultiMeasureDisplayOptions displayOption)
+			: this(doc, view, false, GetChainPoints(p1, p2, measuredLines), distance, onLeftSide, type, properties,
+				parentMeasure, displayOption, null)
+		{
+		}
+
+		/// <summary>
+		/// A chain of a multi measure through the given points. It is drawn with its multi measure
+		/// and is not inserted into the document itself.
+		/// </summary>
+		/// <param name="doc">The document containing this object.</param>
+		/// <param name="view">The view the measure is made for.</param>
+		/// <param name="viewSpecific">Is this a view-specific measure?</param>
+		/// <param name="points">The measure points, in their order along the chain.</param>
+		/// <param name="distance">Distance of the dimension line from the points.</param>
+		/// <param name="onLeftSide">Is the dimension line on the left side of the points?</param>
+		/// <param name="type">Type of the measure</param>
+		/// <param name="properties">Properties for the measure.</param>
+		/// <param name="parentMeasure">The multi measure the chain belongs to.</param>
+		/// <param name="displayOption">Which chain of the multi measure this is.</param>
+		/// <param name="arrowBasePoints">The measured points the guide lines start at; may be null.</param>
+		public BMeasure(Document doc, IView view, bool viewSpecific, Vector3List points, double distance, bool onLeftSide,
+			MeasureType type, MeasureProperties properties, BMeasureMulti parentMeasure, MultiMeasureDisplayOptions displayOption,
+			Vector3List arrowBasePoints) : base(doc)
+		{
+			ObjectVersion = 3;
+
+			this.type = type;
+			this.distance = distance;
+			this.onLeftSide = onLeftSide;
+			this.lines = new MeasureLineList();
+			linesBounded = true;
+
+			objectProps.Add((MeasureProperties)properties.Clone());
+
+			p1 = (Vector3)points[0].Clone();
+			p2 = (Vector3)points[points.Count - 1].Clone();
+			this.points = new Vector3List(points);
+			this.parentMeasure = parentMeasure;
+			this.displayOption = displayOption;
+			this.arrowBasePoints = arrowBasePoints != null ? new Vector3List(arrowBasePoints) : new Vector3List();
+
+			objectViewSpecific = viewSpecific;
+
+			CreateLines();
+			drawingPriority = 12;
+		}
+
+		/// <summary>
+		/// p1, the ends of the lines moved onto the line p1-p2 (those between p1 and p2, each
+		/// once) and p2, in their order from p1.
+		/// </summary>
+		private static Vector3List GetChainPoints(Vector3 p1, Vector3 p2, Line3List measuredLines)
+		{
+			var axis = new Line3(p1, p2);
+			var inner = new Vector3List();
+			if (measuredLines != null && !p1.NearEqual(p2))
+			{
+				foreach (Line3 line in measuredLines)
+				{
+					foreach (Vector3 end in new Vector3[] { line.p1, line.p2 })
+					{
+						Vector3 foot = axis.PerpendicularPoint(end);
+						if (!axis.OnLineSegment(foot) || foot.NearEqual(p1) || foot.NearEqual(p2))
+						{
+							continue;
+						}
+						if (inner.Find(p => p.NearEqual(foot)) == null)
+						{
+							inner.Add(foot);
+						}
+					}
+				}
+			}
+			inner.Sort((a, b) => p1.GetDistanceTo(a).CompareTo(p1.GetDistanceTo(b)));
+
+			var result = new Vector3List();
+			result.Add(new Vector3(p1));
+			result.AddRange(inner);
+			result.Add(new Vector3(p2));
+			return result;
+		}
+
+		/// <summary>
 		/// Copy-Constructor for CMeasure.
 		/// </summary>
 		/// <param name="source">Source-CMeasure.</param>
@@ -240,6 +353,12 @@ namespace Torvolio.CyCore.Measurement
 			if (source.lineMidPoint != null)
 			{
 				this.lineMidPoint = (Vector3)source.lineMidPoint.Clone();
+			}
+			this.parentMeasure = source.parentMeasure;
+			this.displayOption = source.displayOption;
+			if (source.arrowBasePoints != null)
+			{
+				this.arrowBasePoints = new Vector3List(source.arrowBasePoints);
 			}
 		}
 		#endregion
@@ -281,6 +400,12 @@ namespace Torvolio.CyCore.Measurement
 				Torvolio.PrilaZo.Logging.Log(this, "Deserialization of CMeasure.points failed!", ex, 
 					Torvolio.PrilaZo.LoggingType.Error);
 				this.points = new Vector3List();
+			}
+
+			if (this.ObjectVersion >= 3)
+			{
+				this.displayOption = (MultiMeasureDisplayOptions)info.GetValue("displayOption", typeof(MultiMeasureDisplayOptions));
+				this.arrowBasePoints = (Vector3List)info.GetValue("arrowBasePoints", typeof(Vector3List));
 			}
 		}
 
@@ -754,7 +879,7 @@ namespace Torvolio.CyCore.Measurement
 		#region Methods
 		public void InsertLines(Document.UndoMode undoMode)
 		{
-			if (IsHeightMeasure)
+			if (IsHeightMeasure || insertionBeforeUpdate)
 			{
 				return;
 			}
@@ -773,12 +898,34 @@ namespace Torvolio.CyCore.Measurement
 			}
 		}
 
+		/// <summary>
+		/// Builds the lines again in the given 2D view manager (null: in the active 2D view, else
+		/// the first 2D view of the document).
+		/// </summary>
+		public void CreateLines(ViewMan2D viewMan)
+		{
+			this.linesViewMan = viewMan;
+			try
+			{
+				CreateLines();
+			}
+			finally
+			{
+				this.linesViewMan = null;
+			}
+		}
+
 		public virtual void CreateLines()
 		{
+			if (insertionBeforeUpdate)
+			{
+				return;
+			}
+
 			this.lines.Clear();
 			
-			ViewMan2D vMan = null;
-			ViewMap2D map = Application.ActiveViewMap as ViewMap2D;
+			ViewMan2D vMan = this.linesViewMan;
+			ViewMap2D map = vMan != null ? vMan[0] as ViewMap2D : Application.ActiveViewMap as ViewMap2D;
 
 			if (map == null)
 			{
@@ -792,7 +939,7 @@ namespace Torvolio.CyCore.Measurement
 					}
 				}
 			}
-			else
+			else if (vMan == null)
 			{
 				vMan = map.ViewMan as ViewMan2D;
 			}
@@ -814,7 +961,7 @@ namespace Torvolio.CyCore.Measurement
 				return;
 			}
 
-			if ((this.type == MeasureType.MultiNPoints) || (this.type == MeasureType.CumulativeNPoints))
+			if (HasGivenPoints)
 			{
 				for (int i = 0; i < points.Count - 1; i++)
 				{
@@ -1482,12 +1629,12 @@ namespace Torvolio.CyCore.Measurement
 				if (sectionViewMan != null)
 				{
 					//workaround to avoid clipping
-					sectionViewMan.InsertLineSegmentNoClip(this, worldP1V, worldP2V, LineProperties.Default,
+					sectionViewMan.InsertLineSegmentNoClip(RepresentationOwner, worldP1V, worldP2V, LineProperties.Default,
 						V2DObjectBehaviorFlags.DrawSelectedOnly);
 				}
 				else
 				{
-					viewMan.InsertLineSegment(this, worldP1V, worldP2V, LineProperties.Default, V2DObjectBehaviorFlags.DrawSelectedOnly);
+					viewMan.InsertLineSegment(RepresentationOwner, worldP1V, worldP2V, LineProperties.Default, V2DObjectBehaviorFlags.DrawSelectedOnly);
 				}
 
 				//display arrows at the end of measurement line
@@ -1503,7 +1650,7 @@ namespace Torvolio.CyCore.Measurement
 					int i4 = poly1.Points.Add(poly1.Points[0].AddedToPoint(distanceToText, screenDir));
 
 					poly1.Closed = true;
-					viewMan.InsertPoly2(this, poly1, LineProperties.Default, fillProps, V2DObjectBehaviorFlags.DrawSelectedOnly);
+					viewMan.InsertPoly2(RepresentationOwner, poly1, LineProperties.Default, fillProps, V2DObjectBehaviorFlags.DrawSelectedOnly);
 				}
 
 				var singleLineP2 = new Vector2(viewMan.WCtoViewManC(lines[lines.Count - 1].P2));
@@ -1517,7 +1664,24 @@ namespace Torvolio.CyCore.Measurement
 				int i8 = poly2.Points.Add(poly2.Points[0].AddedToPoint(distanceToText, screenDir));
 
 				poly2.Closed = true;
-				viewMan.InsertPoly2(this, poly2, LineProperties.Default, fillProps, V2DObjectBehaviorFlags.DrawSelectedOnly);
+				viewMan.InsertPoly2(RepresentationOwner, poly2, LineProperties.Default, fillProps, V2DObjectBehaviorFlags.DrawSelectedOnly);
+
+				//guide lines from the measured points of a multi measure's chain to its dimension line
+				if (arrowBasePoints != null)
+				{
+					var dimensionLine = new Line2(screenP1V, screenP2V);
+					foreach (Vector3 basePoint in arrowBasePoints)
+					{
+						var screenBase = new Vector2(viewMan.WCtoViewManC(basePoint));
+						var foot = dimensionLine.PerpendicularPoint(screenBase);
+						if (!foot.NearEqual(screenBase))
+						{
+							viewMan.InsertLineSegment(RepresentationOwner, viewMan.ViewManCtoWC(new Vector3(screenBase)),
+								viewMan.ViewManCtoWC(new Vector3(foot)), Props.GuideLineProps,
+								V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
+						}
+					}
+				}
 			}
 
 			foreach (BMeasureLine l in lines)
@@ -1876,7 +2040,7 @@ namespace Torvolio.CyCore.Measurement
 		#region Implements ISerializable
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
-			ObjectVersion = 2;
+			ObjectVersion = 3;
 			base.GetObjectData(info, context);
 			info.AddValue("measureType", this.type);
 			info.AddValue("linesBounded", this.linesBounded);
@@ -1910,12 +2074,14 @@ namespace Torvolio.CyCore.Measurement
 			}
 
 			Vector3List value = null;
-			if ((this.type == MeasureType.MultiNPoints) || (this.type == MeasureType.CumulativeNPoints))
+			if (HasGivenPoints)
 			{
 				value = this.points;
 			}
 
 			info.AddValue("points", value);
+			info.AddValue("displayOption", this.displayOption);
+			info.AddValue("arrowBasePoints", this.arrowBasePoints);
 		}
 		#endregion
 
@@ -2015,7 +2181,19 @@ namespace Torvolio.CyCore.Measurement
 		[AssignableProperty(typeof(ResourceHelper), "strCommonProps", AssignablePropertyType.None)]
 		public MeasureProperties Props { get { return objectProps.GetTypedObject(typeof(MeasureProperties)) as MeasureProperties; } }
 
-		public double Distance { get { return this.distance; } }
+		public double Distance { get { return this.distance; } set { this.distance = value; } }
+
+		/// <summary>
+		/// The multi measure whose chain this is; null for a measure of its own. The chain is drawn
+		/// as a part of it.
+		/// </summary>
+		public BMeasureMulti ParentMeasure { get { return this.parentMeasure; } set { this.parentMeasure = value; } }
+
+		/// <summary>
+		/// Set while the measure is inserted before the objects it measures are in place (e.g. with
+		/// the copy of a storey): its lines are then neither built nor inserted.
+		/// </summary>
+		public bool InsertionBeforeUpdate { get { return this.insertionBeforeUpdate; } set { this.insertionBeforeUpdate = value; } }
 
 		public bool OnLeftSide { get { return this.onLeftSide; } }
 
@@ -2024,6 +2202,24 @@ namespace Torvolio.CyCore.Measurement
 		public Vector3 P2 { get { return this.p2; } }
 
 		private bool IsHeightMeasure { get { return this.type == MeasureType.Height1 || this.type == MeasureType.Height2; } }
+
+		/// <summary>
+		/// Whether the measure measures the points it was given (not those found along p1-p2).
+		/// </summary>
+		private bool HasGivenPoints
+		{
+			get
+			{
+				return this.type == MeasureType.MultiNPoints || this.type == MeasureType.CumulativeNPoints ||
+					this.type == MeasureType.Linear || this.type == MeasureType.XCoord ||
+					this.type == MeasureType.YCoord || this.type == MeasureType.Thickness;
+			}
+		}
+
+		/// <summary>
+		/// The object the drawing of the measure belongs to: its multi measure, else itself.
+		/// </summary>
+		internal BaseObject RepresentationOwner { get { return this.parentMeasure != null ? (BaseObject)this.parentMeasure : this; } }
 		#endregion
 	}
 }

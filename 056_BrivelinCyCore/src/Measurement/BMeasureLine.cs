@@ -110,6 +110,15 @@ namespace Torvolio.CyCore.Measurement
 			}
 		}
 
+		/// <summary>
+		/// The object the drawing of the line belongs to: the multi measure of its measure, else
+		/// the line itself.
+		/// </summary>
+		private BaseObject RepresentationOwner
+		{
+			get { return this.parent != null && this.parent.ParentMeasure != null ? this.parent.RepresentationOwner : this; }
+		}
+
 		#endregion
 
 		/// <summary>
@@ -160,11 +169,11 @@ namespace Torvolio.CyCore.Measurement
 			V2DObjectBehaviorFlags flags = V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable;
 			if (section != null)
 			{
-				section.InsertLineSegmentNoClip(this, w1, w2, lineProps, flags);
+				section.InsertLineSegmentNoClip(this.RepresentationOwner, w1, w2, lineProps, flags);
 			}
 			else
 			{
-				viewMan.InsertLineSegment(this, w1, w2, lineProps, flags);
+				viewMan.InsertLineSegment(this.RepresentationOwner, w1, w2, lineProps, flags);
 			}
 		}
 
@@ -254,7 +263,7 @@ namespace Torvolio.CyCore.Measurement
 					Poly2 circle = new Circle2(end, half).Discretize(32);
 					FillProperties fill = props.MarginStyle == MarginStyle.Interior ?
 						new FillProperties(FillStyle.Solid, props.MarginLineProps.LineColor) : FillProperties.Empty;
-					viewMan.InsertPoly2(this, circle, props.MarginLineProps, fill,
+					viewMan.InsertPoly2(this.RepresentationOwner, circle, props.MarginLineProps, fill,
 						V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 					break;
 				}
@@ -274,7 +283,7 @@ namespace Torvolio.CyCore.Measurement
 						arrow.Points.Add(a);
 						arrow.Points.Add(b);
 						arrow.Closed = true;
-						viewMan.InsertPoly2(this, arrow, props.MarginLineProps,
+						viewMan.InsertPoly2(this.RepresentationOwner, arrow, props.MarginLineProps,
 							new FillProperties(FillStyle.Solid, props.MarginLineProps.LineColor),
 							V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable);
 					}
@@ -342,7 +351,7 @@ namespace Torvolio.CyCore.Measurement
 			{
 				v2dText.Tag = view;
 			}
-			viewMan.InsertV2DObject(this, v2dText);
+			viewMan.InsertV2DObject(this.RepresentationOwner, v2dText);
 		}
 
 		public override void Insert3DRep(ViewMan3D viewMan)

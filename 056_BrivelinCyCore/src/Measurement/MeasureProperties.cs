@@ -6,6 +6,7 @@ using Torvolio.CyGUI.Drawing;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.V2D;
 using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
 
 namespace Torvolio.CyCore.Measurement
 {
@@ -15,7 +16,7 @@ namespace Torvolio.CyCore.Measurement
 	/// measured values are written (<see cref="GetFormatedText"/>).
 	/// </summary>
 	[Serializable]
-	public class MeasureProperties : BaseProperties
+	public class MeasureProperties : BaseProperties, ICyDialogDefaultsProvider
 	{
 		private MeasureType measureType;
 		private TextProperties textProps;
@@ -268,6 +269,48 @@ namespace Torvolio.CyCore.Measurement
 				result += " " + unit.PresentationDescription.Token;
 			}
 			return result;
+		}
+
+		/// <summary>
+		/// Reads the defaults of the measure (its text, marks, lengths and how values are written)
+		/// from the dialog category.
+		/// </summary>
+		public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
+		{
+			CyConfigCategory category = eventArgs.ConfigCategory;
+			if (category == null)
+			{
+				return false;
+			}
+			this.textProps.ReadDefaults(eventArgs);
+			this.textBehavior = (TextBehavior)category.GetValue<int>("MeasureTextBehavior", (int)this.textBehavior);
+			this.marginStyle = (MarginStyle)category.GetValue<int>("MeasureMarginStyle", (int)this.marginStyle);
+			this.guideLength = category.GetValue<double>("MeasureGuideLength", this.guideLength);
+			this.marginLength = category.GetValue<double>("MeasureMarginLength", this.marginLength);
+			this.extensionLength = category.GetValue<double>("MeasureExtensionLength", this.extensionLength);
+			this.DecimalPlaces = category.GetValue<int>("MeasureDecimalPlaces", this.decimalPlaces);
+			this.roundLastPlace05 = category.GetValue<bool>("MeasureRoundLastPlace05", this.roundLastPlace05);
+			this.showMeasureUnit = category.GetValue<bool>("MeasureShowUnit", this.showMeasureUnit);
+			return true;
+		}
+
+		public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
+		{
+			CyConfigCategory category = eventArgs.ConfigCategory;
+			if (category == null)
+			{
+				return false;
+			}
+			this.textProps.WriteDefaults(eventArgs);
+			category.SetValue("MeasureTextBehavior", (int)this.textBehavior);
+			category.SetValue("MeasureMarginStyle", (int)this.marginStyle);
+			category.SetValue("MeasureGuideLength", this.guideLength);
+			category.SetValue("MeasureMarginLength", this.marginLength);
+			category.SetValue("MeasureExtensionLength", this.extensionLength);
+			category.SetValue("MeasureDecimalPlaces", this.decimalPlaces);
+			category.SetValue("MeasureRoundLastPlace05", this.roundLastPlace05);
+			category.SetValue("MeasureShowUnit", this.showMeasureUnit);
+			return category.Configuration.PersistChanges();
 		}
 
 		private void CopyOwnValuesTo(MeasureProperties target)

@@ -1,7 +1,8 @@
 namespace Torvolio.CyCore.Measurement
 {
 	/// <summary>
-	/// The kinds of measure: one distance, chains of distances (automatic or picked), heights and cumulative chains.
+	/// The kinds of measure: one distance, chains of distances (automatic or picked), heights and cumulative chains;
+	/// the last ones are the chains of a multi measure (<see cref="BMeasureMulti"/>).
 	/// </summary>
 	public enum MeasureType
 	{
@@ -12,5 +13,15 @@ namespace Torvolio.CyCore.Measurement
 		Height2,
 		CumulativeAuto,
 		CumulativeNPoints,
+		/// <summary>A chain through given points.</summary>
+		Linear,
+		/// <summary>The sub type of the properties of the multi measures of walls (8, the list the plug-in registers them in).</summary>
+		LinearMultiAEC = 8,
+		/// <summary>The chain of a multi measure along x: the ends of the measured lines.</summary>
+		XCoord,
+		/// <summary>The chain of a multi measure along y.</summary>
+		YCoord,
+		/// <summary>The chain of a multi measure across the wall thicknesses.</summary>
+		Thickness,
 	}
 }

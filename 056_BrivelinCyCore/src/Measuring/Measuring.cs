@@ -50,7 +50,7 @@ namespace Torvolio.CyCore.Measuring
 		/// Ignores views that are missing, not graphic, or have no document; the new tool is pushed
 		/// on the document's tool stack.
 		/// </summary>
-		public void OnMeasuringHow1Click(IView activeView)
+		public static void OnMeasuringHow1Click(IView activeView)
 		{
 			if (activeView == null) return;
 			if (!activeView.IsGraphicView) return;
@@ -68,7 +68,7 @@ namespace Torvolio.CyCore.Measuring
 			}
 		}
 
-		public void OnMeasuringHow2Click(IView activeView)
+		public static void OnMeasuringHow2Click(IView activeView)
 		{
 			if (activeView == null) return;
 			if (!activeView.IsGraphicView) return;
@@ -86,9 +86,27 @@ namespace Torvolio.CyCore.Measuring
 		}
 
 		/// <summary>
+		/// Measures along a polygon (<see cref="MeasuringToolPolygon"/>).
+		/// </summary>
+		public static void OnMeasuringHow3Click(IView activeView)
+		{
+			if (activeView != null && activeView.IsGraphicView && activeView.Document != null)
+				activeView.Document.ToolStack.Push(new MeasuringToolPolygon(activeView.Document, activeView.ActiveFoil), true);
+		}
+
+		/// <summary>
+		/// Measures an angle (<see cref="MeasuringToolAngle"/>).
+		/// </summary>
+		public static void OnMeasuringHow4Click(IView activeView)
+		{
+			if (activeView != null && activeView.IsGraphicView && activeView.Document != null)
+				activeView.Document.ToolStack.Push(new MeasuringToolAngle(activeView.Document, activeView.ActiveFoil), true);
+		}
+
+		/// <summary>
 		/// Edits a fresh default instance, so changes here are not kept anywhere.
 		/// </summary>
-		public void OnMeasuringRightClick(IView activeView)
+		public static void OnMeasuringRightClick(IView activeView)
 		{
 			var props = new MeasuringProperties();
 			if (props == null)

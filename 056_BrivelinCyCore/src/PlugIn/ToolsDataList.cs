@@ -117,6 +117,21 @@ namespace Torvolio.CyCore.PlugIn
 			}
 		}
 
+		/// <summary>
+		/// The tool of the list with the tool ID; null when the list has none.
+		/// </summary>
+		public ToolsData this[Guid toolID]
+		{
+			get
+			{
+				for (int i = 0; i < this.count; i++)
+				{
+					if (this.items[i] != null && this.items[i].ToolID == toolID) return this.items[i];
+				}
+				return null;
+			}
+		}
+
 		public virtual int Add(ToolsData value)
 		{
 			this.CheckWritable();

@@ -400,6 +400,18 @@ namespace Torvolio.CyCore.Serialization
                     }
 					doc.InvalidateLayerBoundaries(null);
 
+                    // every reference is linked again: tell the foils and the document
+                    List<BFoil> loadedFoils = new List<BFoil>();
+                    foreach (BFoil foil in doc.DocumentGroup.BaseObjectList)
+                    {
+                        loadedFoils.Add(foil);
+                    }
+                    foreach (BFoil foil in loadedFoils)
+                    {
+                        foil.FireReconstructedReferencesEvent(EventArgs.Empty);
+                    }
+                    doc.FireReconstructedReferencesEvent(EventArgs.Empty);
+
                     // collect solid shapes of foils
                     // because theeir SolidGeometry are needed in the layer reconstruction
                     i = 1;

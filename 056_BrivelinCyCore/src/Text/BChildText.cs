@@ -17,7 +17,7 @@ namespace Torvolio.CyCore.Text
 		[NonSerialized]
 		private BaseObject parent;
 		private int childTextIndex;
-		private bool autoText;
+		private ChildTextProperties childTextProps;
 
 		public BChildText(Document doc, BaseObject parentObject, IView view, TextProperties properties,
 			bool autoText, Type baseObjectType)
@@ -46,7 +46,7 @@ namespace Torvolio.CyCore.Text
 				properties ?? FindDefaultProperties(baseObjectType, subType))
 		{
 			this.childTextIndex = childIndex;
-			this.autoText = autoText;
+			this.childTextProps = new ChildTextProperties(autoText, true);
 			this.Parent = parentObject;
 			this.RebuildText();
 		}
@@ -55,7 +55,7 @@ namespace Torvolio.CyCore.Text
 			: base(source)
 		{
 			this.childTextIndex = source.childTextIndex;
-			this.autoText = source.autoText;
+			this.childTextProps = new ChildTextProperties(source.childTextProps);
 			this.Parent = source.parent;
 		}
 
@@ -66,7 +66,7 @@ namespace Torvolio.CyCore.Text
 			: base(source)
 		{
 			this.childTextIndex = source.childTextIndex;
-			this.autoText = source.autoText;
+			this.childTextProps = new ChildTextProperties(source.childTextProps);
 			if (source.parent != null)
 			{
 				this.RemoveReferenceTo(source.parent);
@@ -78,7 +78,7 @@ namespace Torvolio.CyCore.Text
 			: base(info, context)
 		{
 			this.childTextIndex = info.GetInt32("ChildTextIndex");
-			this.autoText = info.GetBoolean("AutoText");
+			this.childTextProps = new ChildTextProperties(info.GetBoolean("AutoText"), info.GetBoolean("AutoPlace"));
 		}
 
 		private static Vector3 GetStartPosition(BaseObject parentObject, int childIndex)
@@ -131,12 +131,20 @@ namespace Torvolio.CyCore.Text
 		}
 
 		/// <summary>
+		/// What the text takes from its parent (the text, the place).
+		/// </summary>
+		public ChildTextProperties ChildTextProps
+		{
+			get { return this.childTextProps; }
+		}
+
+		/// <summary>
 		/// Whether the text is taken from the parent.
 		/// </summary>
 		public bool AutoText
 		{
-			get { return this.autoText; }
-			set { this.autoText = value; }
+			get { return this.childTextProps.AutoText; }
+			set { this.childTextProps.AutoText = value; }
 		}
 
 		#endregion
@@ -144,8 +152,8 @@ namespace Torvolio.CyCore.Text
 		#region parent
 
 		/// <summary>
-		/// Takes the text (when it is automatic), the position, the angle and the alignment from
-		/// the parent again.
+		/// Takes the text (when it is automatic) and, when it is placed automatically, the
+		/// position, the angle and the alignment from the parent again.
 		/// </summary>
 		public virtual void RebuildText()
 		{
@@ -156,9 +164,13 @@ namespace Torvolio.CyCore.Text
 				return;
 			}
 
-			if (this.autoText)
+			if (this.childTextProps.AutoText)
 			{
 				props.Text = provider.GetAutoText(this.childTextIndex) ?? string.Empty;
+			}
+			if (!this.childTextProps.AutoPlace)
+			{
+				return;
 			}
 			props.Angle = provider.GetAutoAngle(this.childTextIndex);
 			props.TextData.HAlign = provider.GetAutoHAlign(this.childTextIndex);
@@ -251,7 +263,8 @@ namespace Torvolio.CyCore.Text
 		{
 			base.GetObjectData(info, context);
 			info.AddValue("ChildTextIndex", this.childTextIndex);
-			info.AddValue("AutoText", this.autoText);
+			info.AddValue("AutoText", this.childTextProps.AutoText);
+			info.AddValue("AutoPlace", this.childTextProps.AutoPlace);
 		}
 
 		#endregion

@@ -94,6 +94,17 @@ namespace Torvolio.CyCore.Text
 		}
 
 		/// <summary>
+		/// Makes the font of the text data once, so that a family the system lacks is replaced by
+		/// the default family (see TextData.CreateFont) before the text is measured or drawn.
+		/// </summary>
+		public void CreateFontObject()
+		{
+			using (Font created = this.textData.CreateFont())
+			{
+			}
+		}
+
+		/// <summary>
 		/// Measures the text as DIN measures texts (<see cref="V2D.V2DText.GetTextBoxDIN(Graphics, Font, string, ref double, ref double, ref double, bool)"/>)
 		/// on the view's form (or the main window): for a scaled text the box in world units,
 		/// otherwise its size on paper in metres (the view's scale makes world units of it). The
@@ -137,6 +148,22 @@ namespace Torvolio.CyCore.Text
 				}
 				return true;
 			}
+		}
+
+		/// <summary>
+		/// Reads the default font settings of the text (those of its text data).
+		/// </summary>
+		public virtual bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
+		{
+			return this.textData.ReadDefaults(eventArgs);
+		}
+
+		/// <summary>
+		/// Writes the font settings of the text as defaults.
+		/// </summary>
+		public virtual bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
+		{
+			return this.textData.WriteDefaults(eventArgs);
 		}
 
 		public override void CopyValuesTo(CyDialogData destination)

@@ -157,6 +157,15 @@ namespace Torvolio.CyCore.UndoRedo
 		{
 			get { return currentEntry; }
 		}
+
+		/// <summary>
+		/// True while Undo or Redo replays an entry, so handlers of the objects it inserts and
+		/// removes can tell a replay from a user's edit.
+		/// </summary>
+		public bool IsReplaying
+		{
+			get { return isReplaying; }
+		}
 		#endregion
 
 		#region Control functions
@@ -576,7 +585,9 @@ namespace Torvolio.CyCore.UndoRedo
                 Application.AddToRedoListBox(entry.Description);
 
                 // Do the actual undo operation
-                BaseObjectCollList affectedObjs = currentEntry.UndoRedo(true);
+                isReplaying = true;
+                BaseObjectCollList affectedObjs;
+                try { affectedObjs = currentEntry.UndoRedo(true); } finally { isReplaying = false; }
                 new UndoRedoData(currentEntry, true).Notify(document);
 
 				// Now clean up the original entry
@@ -698,7 +709,9 @@ namespace Torvolio.CyCore.UndoRedo
                 Application.AddToUndoListBox(entry.Description);
 
                 // Do the actual redo operation
-                BaseObjectCollList affectedObjs = currentEntry.UndoRedo(false);
+                isReplaying = true;
+                BaseObjectCollList affectedObjs;
+                try { affectedObjs = currentEntry.UndoRedo(false); } finally { isReplaying = false; }
                 new UndoRedoData(currentEntry, false).Notify(document);
 
 				// Now clean up the original entry
@@ -849,5 +862,6 @@ namespace Torvolio.CyCore.UndoRedo
 		}
         #endregion
         private bool isJustUndone = false;
+        private bool isReplaying = false;
 	}	// End of class UndoManager
 }

@@ -39,6 +39,14 @@ namespace Torvolio.CyCore.V2D
 		}
 		#endregion CopyConstructors
 
+		/// <summary>
+		/// New marker properties with the default values (a black marker).
+		/// </summary>
+		public static MarkerProperties Default
+		{
+			get { return new MarkerProperties(); }
+		}
+
         /// <summary>
         /// Only the colour is read; base class fields are not restored from the stream here.
         /// </summary>

@@ -510,6 +510,22 @@ namespace Torvolio.CyMath.Geo2D
       return IntersectLineResult.LinesIntersect;
     }
 
+    /// <summary>
+    /// Intersection point of the two segments, written into result: Completed when the lines
+    /// meet at a point of both segments (ends included), else Failed and result unchanged.
+    /// </summary>
+    public IntersectLineResult IntersectLineOnBothSegments(Line2 line, Vector2 result)
+    {
+      IntersectionResult ir = this.Intersection(line);
+      if (!ir.IsIntersecting)
+        return IntersectLineResult.Failed;
+      double ta = Util.Epsilon / Math.Max(this.Length, Util.Epsilon), tb = Util.Epsilon / Math.Max(line.Length, Util.Epsilon);
+      if (ir.LambdaA < -ta || ir.LambdaA > 1.0 + ta || ir.LambdaB < -tb || ir.LambdaB > 1.0 + tb)
+        return IntersectLineResult.Failed;
+      result.CopyValuesFrom(ir.Intersection2);
+      return IntersectLineResult.Completed;
+    }
+
     public override string ToString()
     {
       return "Line2 " + p1 + " - " + p2;

@@ -582,7 +582,7 @@ namespace DortaRo.Elements.BarElements
                 if (tree == null)
                 {
                     tree = new NcTree();
-                    Bough = tree.Root.AddClient(Bough);
+                    Bough = tree.Root.InsertBough(Bough);
                 }
                 NcNode beam = Bough;
                 beam.MaterialID = material;

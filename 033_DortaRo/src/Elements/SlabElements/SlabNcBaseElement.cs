@@ -651,7 +651,7 @@ namespace DortaRo.Elements.SlabElements
         if (root == null)
         {
           root = new NcTree();
-          Bough = (NcNode)root.Root.AddClient(Bough);
+          Bough = (NcNode)root.Root.InsertBough(Bough);
         }
         NcNode node = Bough;
         node.MaterialID = idMaterial;

@@ -12,7 +12,7 @@ namespace FenviVan.MelvaTix.IxreTia
     using Torvolio.CyMath.Geo3D;
     using Torvolio.CyNcStruct;
     using Torvolio.CyNcStruct.CAM;
-    using Torvolio.CyNcStruct.CAM.CncSaws;
+    using Torvolio.CyNcStruct.CAM;
     using Torvolio.CyNcStruct.CAM.MachOper;
     using Torvolio.CyNcStruct.Lib3D;
     using Torvolio.CyNcStruct.NcBaseTypes;
@@ -710,7 +710,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         ridgeArgs.dBackCut = crease.RafterRidgeCutProjection;
                         ridgeArgs.dDrillDia = 0;
                         ridgeArgs.iLocation = paraSaw.RL;
-                        ridgeArgs.refPage = eRefPageTyp.Top;
+                        ridgeArgs.refPage = eRefPageTyp.eTop;
 
                         var mo = ridgeArgs.New_CNC();
                         var nodeHdl = n.CNC_PlaceMachineOperation(mo, ridgeArgs.locPt);

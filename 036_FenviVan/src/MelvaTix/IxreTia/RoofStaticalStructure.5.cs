@@ -304,7 +304,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 Matrix34 mat = Matrix34.FromTwoPoints( axis.Org, axis.End);
                 // The beam runs from Org along the axis with posture TopCenter. Its length is the
                 // length of the axis, and its cross-section comes from the template.
-                NcNode node = new NcTree().Root.CreateBeamNode( true, ResourceHelper.GetString( "strTiePiece"), mat, eAxisPosture.TopCenter, axis.Dir.Length, cache.tiePieceTemplate.Width, cache.tiePieceTemplate.Height, 0);
+                NcNode node = new NcTree().Root.CreateBeamNode( true, ResourceHelper.GetString( "strTiePiece"), mat, eAxisPosture.eTopMiddle, axis.Dir.Length, cache.tiePieceTemplate.Width, cache.tiePieceTemplate.Height, 0);
                 if ( node != null)
                 {
                     // The type code 10010 marks tie-piece nodes. Its meaning comes from elsewhere
@@ -559,7 +559,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             {
                                 // Geänderte Zangen auch korrigieren
                                 NcTree tree = new NcTree();
-                                existTiePiece.Bough = tree.Root.AddClient( tiePieceNewNode);
+                                existTiePiece.Bough = tree.Root.InsertBough( tiePieceNewNode);
                                 existTiePiece.ConstructSolidGeometry();
                             }
                             else

@@ -51,7 +51,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				}
 				else
 				{
-					global::Torvolio.CyNcStruct.CAM.NcPage page = new global::Torvolio.CyNcStruct.CAM.NcPage(bough, default(global::Torvolio.CyNcStruct.eRefPageTyp));
+					global::Torvolio.CyNcStruct.Lib3D.NcPage page = new global::Torvolio.CyNcStruct.Lib3D.NcPage(bough, default(global::Torvolio.CyNcStruct.eRefPageTyp));
 					// Samples the page at half its Y size and minus half its Z size, which is the
 					// middle of the section in the page's frame.
 					global::Torvolio.CyNcStruct.Lib3D.RayXYZ @ray = page.GetRay(0.5 * page.sizeY, -0.5 * page.sizeZ);
@@ -279,12 +279,12 @@ namespace FenviVan.MelvaTix.IxreTia
 								plane1 = new global::Torvolio.CyMath.PlanePN(planeRay1.Org + planeRay1.Dir * 0.5, global::Torvolio.CyMath.Vector3.Normalize(new global::Torvolio.CyMath.Vector3(0.0 - planeRay1.Dir.y, planeRay1.Dir.x, 0.0)));
 								// This cut uses 0.2 as its numeric argument, whereas every other
 								// CNC_PlaceSaw call in this method uses 0.0.
-								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, plane1, null, 0.2, placeCuts: true);
+								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, plane1, null, 0.2, addCut: true);
 							}
 							else
 							{
 								GetCutPlanes(false, bough, lowPoint, highPoint, ref planeEdge1, ref planeEdge2, ref planeRay1, ref planeRay2, ref plane1, ref plane2);
-								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, plane1, plane2, 0.0, placeCuts: true);
+								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, plane1, plane2, 0.0, addCut: true);
 							}
 						}
 						else
@@ -298,7 +298,7 @@ namespace FenviVan.MelvaTix.IxreTia
 									plane1 = plane2;
 									plane2 = null;
 								}
-								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, plane1, plane2, 0.0, placeCuts: true);
+								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, plane1, plane2, 0.0, addCut: true);
 							}
 							if (secondPlane1 != null || secondPlane2 != null)
 							{
@@ -307,7 +307,7 @@ namespace FenviVan.MelvaTix.IxreTia
 									secondPlane1 = secondPlane2;
 									secondPlane2 = null;
 								}
-								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, secondPlane1, secondPlane2, 0.0, placeCuts: true);
+								global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, lowPoint, secondPlane1, secondPlane2, 0.0, addCut: true);
 							}
 						}
 					}
@@ -335,7 +335,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					if (endPlaneEdge1 != null && endPlaneEdge2 != null)
 					{
 						GetCutPlanes(true, bough, lowPoint, highPoint, ref endPlaneEdge1, ref endPlaneEdge2, ref endPlaneRay1, ref endPlaneRay2, ref endPlane1, ref endPlane2);
-						global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, highPoint, endPlane1, endPlane2, 0.0, placeCuts: true);
+						global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, highPoint, endPlane1, endPlane2, 0.0, addCut: true);
 					}
 					else if (endPlaneEdge1 != null || endPlaneEdge2 != null)
 					{
@@ -360,7 +360,7 @@ namespace FenviVan.MelvaTix.IxreTia
 								endPlane2 = null;
 							}
 						}
-						global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, highPoint, endPlane1, endPlane2, 0.0, placeCuts: true);
+						global::Torvolio.CyNcStruct.CAM.CncSaws.CNC_PlaceSaw(bough, highPoint, endPlane1, endPlane2, 0.0, addCut: true);
 					}
 				}
 				// The method returns true even when no neighbour matched and no cut was placed.

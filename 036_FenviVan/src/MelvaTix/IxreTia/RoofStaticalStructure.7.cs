@@ -395,7 +395,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			if (node != null)
 			{
 				NcTree tree = new NcTree();
-				BeamObject.Bough = tree.Root.AddClient(node);
+				BeamObject.Bough = tree.Root.InsertBough(node);
 				// Lifts the node to the roof level Z, in the same way the dormer pass does.
 				BeamObject.Bough.Movements.Add(
 					new NcMovementTranslation(new Vector3(0.0,0.0,(double)this.roof.GetLevelZ())));
@@ -420,7 +420,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			if (NcNode != null)
 			{
 				NcTree nctree = new NcTree();
-				BeamObject.Bough = nctree.Root.AddClient(NcNode);
+				BeamObject.Bough = nctree.Root.InsertBough(NcNode);
                 BeamObject.Bough.Movements.Add(
                     new NcMovementTranslation(new Vector3(0.0, 0.0, (double)roof.GetLevelZ())));
                 // Adjacent valley edges get the same node, which keeps the primary pass from
@@ -457,7 +457,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     BeamTrimmerJoint beamTrimmerJoin = joistEndData.existTrimmerEle;
                     beamTrimmerJoin.CalculateDepth(joistEndData.ParentAECElement);
                     NcTree ncTree = new NcTree();
-                    beamTrimmerJoin.Bough = ncTree.Root.AddClient(joistEndData.ncNode);
+                    beamTrimmerJoin.Bough = ncTree.Root.InsertBough(joistEndData.ncNode);
                     beamTrimmerJoin.ConstructSolidGeometry();
                     TrimmerBeamList.Remove(joistEndData.existTrimmerEle);
                 }
@@ -487,7 +487,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     BeamTrimmerJoint trimmer = trimmerBoardList[index] as BeamTrimmerJoint;
                     trimmer.CalculateDepth(joistEndData.ParentAECElement);
                     NcTree ncTree = new NcTree();
-                    trimmer.Bough = ncTree.Root.AddClient(joistEndData.ncNode);
+                    trimmer.Bough = ncTree.Root.InsertBough(joistEndData.ncNode);
                     trimmer.ConstructSolidGeometry();
                 }
                 else

@@ -123,7 +123,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             // Works on a clone, so the Material attribute is set on the copy and not on the
             // element's own bough.
-            NcNode node = wel.Bough.Clone() as NcNode;
+            NcNode node = wel.Bough.Clone(null) as NcNode;
             node.Attributes.SetValue("Material", wel.Material.Name, false);
 			return node;
 		}

@@ -33,6 +33,13 @@ namespace Torvolio.CaltaRa
         }
 
         /// <summary>
+        /// For categories of a built-in file type, which need no custom file type ID.
+        /// </summary>
+        public AECCategory(AECCategoryType categoryType, CyFileType fileType) : this(categoryType, fileType, -1)
+        {
+        }
+
+        /// <summary>
         /// For custom categories whose name is given already localized; _flags stays at the enum
         /// default.
         /// </summary>

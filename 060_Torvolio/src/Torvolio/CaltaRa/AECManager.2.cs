@@ -99,7 +99,7 @@ namespace Torvolio.CaltaRa {
 
             // The measurement category is looked up with true as the second argument, unlike the
             // other lookups. The result is used without a null check.
-            BaseObjectCategory objectCatMeasure = Application.Categories.FindCategoryByName(CyCore.Resources.Strings.strCatMeasurement, true);
+            BaseObjectCategory objectCatMeasure = Application.Categories.FindCategoryByName(CyCore.ResourceHelper.GetString("CategoryText_MeasureTools"), true);
             Application.RegisterBaseObjectType(objectCatMeasure, typeof(CaltaRa.Elements.Openings.BOpeningMeasureText), CaltaRa.Resources.Strings.strAxialMeasurement, true);
 
             Application.RegisterBasePropertiesObject(new CyCore.Text.TextProperties(typeof(CaltaRa.Elements.BaseOpening), 0));
@@ -379,7 +379,7 @@ namespace Torvolio.CaltaRa {
 
             // The Rectiver state from before the call is kept so that finally can restore it even
             // when a wall update throws.
-            bool isLoading = SuspendRectiver(args, true);
+            bool isLoading = BeginIntersectionUpdate(args, true);
 
             try {
 
@@ -408,7 +408,7 @@ namespace Torvolio.CaltaRa {
                 // the terrain is cut against their final shape.
                 UpdateClipping(args.Document);
             } finally {
-                ResetRectiver(args, isLoading);
+                EndIntersectionUpdate(args, isLoading);
             }
         }
 
@@ -422,7 +422,7 @@ namespace Torvolio.CaltaRa {
             if (!args.IsValid)
                 return;
 
-            bool isLoading = SuspendRectiver(args);
+            bool isLoading = BeginIntersectionUpdate(args);
 
             try {
                 // The walls are rebuilt before the terrain. When there is no terrain, or no
@@ -442,7 +442,7 @@ namespace Torvolio.CaltaRa {
 
                 terrainObj.Rebuild(false);
             } finally {
-                ResetRectiver(args, isLoading);
+                EndIntersectionUpdate(args, isLoading);
             }
         }
 
@@ -462,7 +462,7 @@ namespace Torvolio.CaltaRa {
             if (!args.IsValid)
                 return;
 
-            UpdateSetIntersections(args, wall, transformed, reactive);
+            fh(args, wall, transformed, reactive);
         }
 
         public static void UpdateOneWall(CaltaRa.Elements.BaseWall wall, bool reactive) {
@@ -523,41 +523,41 @@ namespace Torvolio.CaltaRa {
             if (!args.IsValid)
                 return;
 
-            bool isLoading = SuspendRectiver(args);
+            bool isLoading = BeginIntersectionUpdate(args);
 
             try {
                 // Terrain elements and shapers are inserted as terrain first. This is not part of
                 // the else-if chain below, so one element can be handled by both.
                 if (element is BaseTerrainElement || element is CaltaRa.Elements.Terrain.BaseTerrainShaper)
-                    InsertTerrainElement(args.Environment, element);
+                    AddTerrainElement(args.Environment, element);
 
                 // Bearers and strip foundations derive from BaseWall but have their own insert
                 // paths, so they are kept out of the plain wall branch.
                 if (element is BaseWall && !(element is BaseBearer) && !(element is BaseStripFoundation))
-                    InsertWall(args, element as BaseWall, true);
+                    AddWallIntersections(args, element as BaseWall, true);
                 else if (element is CaltaRa.Elements.Roof.AECRoofElement)
-                    InsertRoofElement(args, element as CaltaRa.Elements.Roof.AECRoofElement);
+                    PrivUpdateRoofElementIntersections(args, element as CaltaRa.Elements.Roof.AECRoofElement);
                 else if (element is BaseOpening)
-                    InsertOpening(args, element as BaseOpening);
+                    HandleOpeningAdded(args, element as BaseOpening);
                 else if (element is BaseCeiling)
-                    InsertCeiling(args, element as BaseCeiling);
+                    PrivUpdateCeilingIntersections(args, element as BaseCeiling);
                 else if(element is BaseChimney)
-                    InsertChimney(args, element as BaseChimney);
+                    ClipChimneyToHoleInRoof(args, element as BaseChimney);
                 else if (element is BaseSupport)
-                    InsertSupport(args, element as BaseSupport);
+                    UpdateSupportApertures(args, element as BaseSupport);
                 else if(element is BaseFloor)
-                    InsertFloor(args, element as BaseFloor);
+                    UpdateIntersectionOfFloor(args, element as BaseFloor);
                 else if (element is BaseBearer)
-                    InsertBearer(args, element as BaseBearer);
+                    fr(args, element as BaseBearer);
                 else if (element is CyCore.IMutatorObject)
-                    InsertMutator(args, element as IMutatorObject);                    
+                    InitUpdate(args, element as IMutatorObject);                    
                 else if (element is BaseStripFoundation)                    
-                    InsertStripFoundation(args, element as BaseStripFoundation, true);
+                    fm(args, element as BaseStripFoundation, true);
                 else if (element is BaseFoundation)
-                    InsertFoundation(args, element as BaseFoundation);
+                    fu(args, element as BaseFoundation);
 
             } finally {
-                ResetRectiver(args, isLoading);
+                EndIntersectionUpdate(args, isLoading);
             }
         }
 
@@ -570,33 +570,33 @@ namespace Torvolio.CaltaRa {
             if (!args.IsValid)
                 return;
 
-            bool isLoading = SuspendRectiver(args);
+            bool isLoading = BeginIntersectionUpdate(args);
 
             try {
                 // The order of the branches matters. The first type test that matches wins, so
                 // subtypes must come before their base types.
                 if (element is BaseWall && !(element is BaseBearer) && !(element is BaseStripFoundation))
-                    RemoveWall(args, element as BaseWall, foil);
+                    RemoveWallIntersections(args, element as BaseWall, foil);
                 else if (element is BaseBearer)
-                    RemoveBearer(args, element as BaseBearer, foil);
+                    fs(args, element as BaseBearer, foil);
                 else if (element is BaseRoof || element is BaseDormer)
-                    RemoveRoofElement(args, element as BaseRoof);
+                    PrivUpdateRoofRootedIntersections(args, element as BaseRoof);
                 else if (element is BaseOpening)
-                    RemoveOpening(args, element as BaseOpening);
+                    HandleOpeningRemoved(args, element as BaseOpening);
                 else if (element is BaseCeiling)
-                    RemoveCeiling(args, element as BaseCeiling);
+                    PrivUpdateCeilingWallIntersections(args, element as BaseCeiling);
                 else if (element is BaseChimney)
-                    RemoveChimney(args, element as BaseChimney);
+                    ClipUponChimney(args, element as BaseChimney);
                 else if (element is BaseSupport)
-                    RemoveSupport(args, element as BaseSupport, foil);
+                    UpdateSupportWithFoil(args, element as BaseSupport, foil);
                 else if (element is BaseTerrainElement || element is CaltaRa.Elements.Terrain.BaseTerrainShaper)
                     RemoveTerrainElement(args.Environment, element);
                 else if (element is BaseFoundation)
-                    RemoveFoundation(args, element as BaseFoundation, foil, true);
+                    PrivUpdateFoilIntersections(args, element as BaseFoundation, foil, true);
                 else if (element is BaseStripFoundation)
-                    RemoveStripFoundation(args, element as BaseStripFoundation, foil, true);
+                    fn(args, element as BaseStripFoundation, foil, true);
                 else if (element is CyCore.IMutatorObject)
-                    RemoveMutator(args, element as IMutatorObject);
+                    FinalizeUpdate(args, element as IMutatorObject);
 
                 // Any exception while removing is logged with its message only and is not
                 // rethrown. Callers cannot tell whether the removal succeeded.
@@ -604,7 +604,7 @@ namespace Torvolio.CaltaRa {
             } catch (Exception ex) {
                 Logging.Log("AECManager.RemoveElement", ex.Message);
             } finally {
-                ResetRectiver(args, isLoading);
+                EndIntersectionUpdate(args, isLoading);
             }
 
         }

@@ -79,7 +79,7 @@ namespace Torvolio.CaltaRa
             }
             // The environment flag must be handed back to RestorePlanIntersectionEnvironment in
             // the finally block. That restores the state even when a post-process throws.
-            var flag4 = SetupPlanIntersectionEnvironment(args);
+            var flag4 = BeginIntersectionUpdate(args);
             try
             {
                 // Bearers and strip foundations are excluded here so that they fall through to
@@ -90,72 +90,72 @@ namespace Torvolio.CaltaRa
                     // PostProcessWall.
                     if (mutationUpdate)
                     {
-                        PostProcessWall(args, element as BaseWall, transformed, reactive, false);
+                        fh(args, element as BaseWall, transformed, reactive, false);
                     }
                     else
                     {
-                        PostProcessWall(args, element as BaseWall, transformed, reactive);
+                        fh(args, element as BaseWall, transformed, reactive);
                     }
                 }
                 else if (element is BaseBearer)
                 {
-                    PostProcessBearer(args, element as BaseBearer);
+                    ft(args, element as BaseBearer);
                 }
                 else if (element is BaseStripFoundation)
                 {
-                    PostProcessStripFoundation(args, element as BaseStripFoundation, transformed, reactive);
+                    fo(args, element as BaseStripFoundation, transformed, reactive);
                 }
                 else if (element is BaseCeiling)
                 {
-                    PostProcessCeiling(args, element as BaseCeiling, reactive);
+                    UpdateIntersectionOfCeiling(args, element as BaseCeiling, reactive);
                 }
                 else if (element is BaseChimney)
                 {
-                    PostProcessChimney(args, element as BaseChimney);
+                    ClipOverChimney(args, element as BaseChimney);
                 }
                 else if (element is BaseInternalCladding)
                 {
-                    PostProcessInternalCladding(args, element as BaseInternalCladding);
+                    ClipInternalCladding(args, element as BaseInternalCladding);
                 }
                 else if (element is BaseSupport)
                 {
-                    PostProcessLintel(args, element as BaseSupport);
+                    UpdateIntersectionElementsOfSupport(args, element as BaseSupport);
                 }
                 else if (element is BaseRoof)
                 {
-                    PostProcessRoof(args, element as BaseRoof);
+                    PrivUpdateRoofIntersections(args, element as BaseRoof);
                 }
                 else if (element is BaseDormer)
                 {
-                    PostProcessDormer(args, element as BaseDormer);
+                    PrivUpdateDormerIntersections(args, element as BaseDormer);
                 }
                 else if (element is BaseOpening)
                 {
-                    PostProcessOpening(args, element as BaseOpening);
+                    HandleOpeningChanged(args, element as BaseOpening);
                 }
                 else if (element is BaseFloor)
                 {
-                    PostProcessFloor(args, element as BaseFloor);
+                    UpdateIntersectionElementsOfFloor(args, element as BaseFloor);
                 }
                 else if (element is BaseStair)
                 {
-                    PostProcessStair(args, element as BaseStair);
+                    UpdateIntersectionOfStair(args, element as BaseStair);
                 }
                 else if (element is BaseTerrainElement || element is BaseTerrainShaper)
                 {
-                    UpdateTerrain(args.Environment, element);
+                    RebuildTerrainFor(args.Environment, element);
                 }
                 else if (element is BaseFoundation)
                 {
-                    PostProcessFoundation(args, element as BaseFoundation);
+                    PrivUpdateFoilIntersections(args, element as BaseFoundation);
                 }
                 else if (element is BaseRailing)
                 {
-                    PostProcessRailing(args, element as BaseRailing);
+                    PrivUpdateRailingIntersections(args, element as BaseRailing);
                 }
                 else if (element is IMutatorObject)
                 {
-                    PostProcessMutatorObject(args, element as IMutatorObject);
+                    UpdateSubtractionElementsClipping(args, element as IMutatorObject);
                 }
                 // A mutation update leaves DoMutation to the caller. Calling it here as well would
                 // mutate the element twice.
@@ -166,7 +166,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                RestorePlanIntersectionEnvironment(args, flag4);
+                EndIntersectionUpdate(args, flag4);
             }
         }
 
@@ -181,7 +181,7 @@ namespace Torvolio.CaltaRa
         /// </summary>
         public static void InsertElements(BFoilAEC foil, BaseObjectCollList objects)
         {
-            if (!CheckObjectList(objects))
+            if (!ContainsIntersectionElements(objects))
             {
                 return;
             }
@@ -190,21 +190,21 @@ namespace Torvolio.CaltaRa
             {
                 return;
             }
-            var flag = SetupPlanIntersectionEnvironment(args);
+            var flag = BeginIntersectionUpdate(args);
             try
             {
                 var forFoil = GetStoryFromFoil(args.Document, foil);
-                UpdateIntersectionsExternal(args, forFoil);
+                UpdateIntersection(args, forFoil);
             }
             finally
             {
-                RestorePlanIntersectionEnvironment(args, flag);
+                EndIntersectionUpdate(args, flag);
             }
         }
 
         public static void RemoveElements(BFoil foil, BaseObjectCollList objects)
         {
-            if (!CheckObjectList(objects))
+            if (!ContainsIntersectionElements(objects))
             {
                 return;
             }
@@ -215,19 +215,19 @@ namespace Torvolio.CaltaRa
             }
             // Undo and redo restore the earlier intersection state themselves, so removals made
             // while replaying an entry are not recomputed.
-            if (args.Document.DocUndoManager.CurrentEntry != null && (args.Document.DocUndoManager.CurrentEntry.TheType == UndoManager.UndoType.Undo || args.Document.DocUndoManager.CurrentEntry.TheType == UndoManager.UndoType.Redo))
+            if (args.Document.DocUndoManager.IsReplaying)
             {
                 return;
             }
-            var flag = SetupPlanIntersectionEnvironment(args);
+            var flag = BeginIntersectionUpdate(args);
             try
             {
                 var forFoil = GetStoryFromFoil(args.Document, foil);
-                UpdateIntersectionsExternal(args, forFoil);
+                UpdateIntersection(args, forFoil);
             }
             finally
             {
-                RestorePlanIntersectionEnvironment(args, flag);
+                EndIntersectionUpdate(args, flag);
             }
         }
 
@@ -310,7 +310,7 @@ namespace Torvolio.CaltaRa
             }
             else
             {
-                var flag = SetupPlanIntersectionEnvironment(args);
+                var flag = BeginIntersectionUpdate(args);
                 try
                 {
                     var baseObjectCollList2 = new BaseObjectCollList();
@@ -381,7 +381,7 @@ namespace Torvolio.CaltaRa
                                         entity.Translate(vec);
                                         if (entity.AllPointsEqual(broom.Contour, true))
                                         {
-                                            broom.ReplaceRoomForAssets(broom2);
+                                            broom.TakeOverFrom(broom2);
                                             // Stop after the first match so that a new room
                                             // inherits from only one old room.
                                             break;
@@ -398,7 +398,7 @@ namespace Torvolio.CaltaRa
                             // Ceilings follow the new room layout before intersections are
                             // recomputed, because those intersections use the ceilings.
                             bstory2.UpdateCeiling();
-                            UpdateIntersectionsExternal(args, bstory2);
+                            UpdateIntersection(args, bstory2);
                         }
                     }
                     // Clears the walls' tags and removes the walls from the working list. What
@@ -416,7 +416,7 @@ namespace Torvolio.CaltaRa
                         if (baseObject5 is AECElement aecElement2)
                         {
                             // A moved window or door changes its host wall's cut-outs, so the host
-                            // wall is intersected again with the story roofs and every roof in the
+                            // wall is clipped again against the story ceilings and every roof in the
                             // document.
                             if (aecElement2 is BaseWindow || aecElement2 is BaseWindowConstruction || aecElement2 is BaseDoor)
                             {
@@ -430,14 +430,14 @@ namespace Torvolio.CaltaRa
                     }
                     if (baseObjectCollList2.Count > 0)
                     {
-                        var list3 = GetRoofs(args.Environment, ObjectSearchScope.GivenObject, story, true);
+                        var list3 = PrivGetCeilingsCollList(args.Environment, ObjectSearchScope.GivenObject, story, true);
                         var list4 = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-                        UpdateIntersectionsWalls(args, baseObjectCollList2, list3, list4, false);
+                        ClipWalls(args, baseObjectCollList2, list3, list4, false);
                     }
                 }
                 finally
                 {
-                    RestorePlanIntersectionEnvironment(args, flag);
+                    EndIntersectionUpdate(args, flag);
                 }
             }
         }
@@ -459,10 +459,10 @@ namespace Torvolio.CaltaRa
             {
                 return;
             }
-            var flag = SetupPlanIntersectionEnvironment(args);
+            var flag = BeginIntersectionUpdate(args);
             try
             {
-                UpdateIntersectionsExternal(args, story);
+                UpdateIntersection(args, story);
                 if (args.Environment.Terrain.TerrainObject != null)
                 {
                     var num = story.Level + story.Height;
@@ -474,7 +474,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                RestorePlanIntersectionEnvironment(args, flag);
+                EndIntersectionUpdate(args, flag);
             }
         }
 
@@ -489,7 +489,7 @@ namespace Torvolio.CaltaRa
             {
                 return;
             }
-            var flag = SetupPlanIntersectionEnvironment(args);
+            var flag = BeginIntersectionUpdate(args);
             try
             {
                 var baseObjectCollList = new BaseObjectCollList();
@@ -513,7 +513,7 @@ namespace Torvolio.CaltaRa
                         // afterwards. A failure is logged and the plan environment is still
                         // restored.
                         broom2.Floor.Document.ViewManRemove(broom2.Floor, false);
-                        PostProcessFloor(args, broom2.Floor);
+                        UpdateIntersectionElementsOfFloor(args, broom2.Floor);
                         broom2.Floor.Document.ViewManInsert(broom2.Floor, false);
                     }
                 }
@@ -524,7 +524,7 @@ namespace Torvolio.CaltaRa
             }
             finally
             {
-                RestorePlanIntersectionEnvironment(args, flag);
+                EndIntersectionUpdate(args, flag);
             }
         }
 

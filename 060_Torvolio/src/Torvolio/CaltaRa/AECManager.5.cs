@@ -195,7 +195,7 @@ namespace Torvolio.CaltaRa
 											}
 											else
 											{
-												Solid roofSolid = Lb(environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
+												Solid roofSolid = PrivGetRoofSolidFromActiveFoil(environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false);
 												if (roofSolid != null)
 												{
 													IBounds foundationBounds = foundation.HullSolid.GetBounds();
@@ -452,7 +452,7 @@ namespace Torvolio.CaltaRa
 				foreach (IBaseObject item in roofs)
 				{
 					BaseRoof roof = (BaseRoof)item;
-					roofSolids.Add(Lb(args.Environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
+					roofSolids.Add(PrivGetRoofSolidFromActiveFoil(args.Environment, roof, eRoofSolidTyp.AboveConstructionLayer, true, false, false));
 				}
 			}
 			if (roofSolids != null)
@@ -591,9 +591,9 @@ namespace Torvolio.CaltaRa
 			foundations.Add(foundation as IBaseObject);
 			BaseObjectCollList otherFoundations = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseFoundation), true);
 			otherFoundations.Remove(foundation);
-			fl(args, foundations, otherFoundations, false);
+			PrivUpdateRoofRigidObjectIntersections(args, foundations, otherFoundations, false);
 			BaseObjectCollList stripFoundations = args.Environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseStripFoundation), true);
-			fl(args, foundations, stripFoundations, false);
+			PrivUpdateRoofRigidObjectIntersections(args, foundations, stripFoundations, false);
 			BEnvironment environment = GetEnvironment(foundation.Document);
 			if (environment == null) return;
 			var terrain = environment.Terrain;

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements.Roof;
+using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Resources;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
@@ -71,7 +72,7 @@ namespace Torvolio.CaltaRa
                             BaseFoundation f = op as BaseFoundation;
                             // The guid check keeps a slab from being clipped against itself when
                             // the same foundation is in both lists.
-                            if (f != null && bearer.ObjectGuid != f.ObjectGuid && f.FoundationProps.FoundationType == FoundationType.Slab)
+                            if (f != null && bearer.ObjectGuid != f.ObjectGuid && f.FoundationProps.FoundationType == FoundationType.BasePlate)
                             {
                                 bearer.ClipAgainstSolids(op.Solids);
                             }
@@ -120,7 +121,7 @@ namespace Torvolio.CaltaRa
             args.Document.ViewManRemove(o, false);
             o.Rebuild(false);
             PrivUpdateFoilIntersections(args, o, o.Foil, false);
-            PrivUpdateIntersectionFoundation(args, o);
+            fu(args, o);
             args.Document.ViewManInsert(o, false);
         }
         private static void PrivUpdateRailingIntersections(UpdateIntersectionArgs args, BaseRailing o)
@@ -283,7 +284,7 @@ namespace Torvolio.CaltaRa
                                 IBounds fb = rcbot.GetBounds();
 
                                 if (sb.IntersectsBounds(fb))
-                                    PrivAddItem(planesList, roof);
+                                    AddUnique(planesList, roof);
 
                                 // The temporary solid serves only the bounds test and is disposed
                                 // here.
@@ -327,7 +328,7 @@ namespace Torvolio.CaltaRa
 
                                     if (cb.IntersectsBounds(fb))
                                     {
-                                        PrivAddItem(planesList, roof);
+                                        AddUnique(planesList, roof);
                                         break;
                                     }
                                 }
@@ -358,7 +359,7 @@ namespace Torvolio.CaltaRa
                                 IBounds fb = rcbot.GetBounds();
 
                                 if (sb.IntersectsBounds(fb))
-                                    PrivAddItem(planesList, roof);
+                                    AddUnique(planesList, roof);
 
                                 rcbot.Dispose();
                             }
@@ -473,20 +474,20 @@ namespace Torvolio.CaltaRa
 
             #region Clipping propertie collection
             BaseObjectCollList walls = new BaseObjectCollList { };
-            PrivUpdateWallObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers, walls);
+            CollectWallsToClip(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers, walls);
 
             BaseObjectCollList ceilings = PrivGetCeilingsCollList(env, ObjectSearchScope.Document, null, true);
 
-            BaseObjectCollList floors = PrivGetFloorCollList(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers);
+            BaseObjectCollList floors = GetAndUpdateClipFloors(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers);
 
-            BaseObjectCollList upstanding_beams = PrivGetWallSetCollList(env, ObjectSearchScope.Document, null, WallType.UpstandBeam);
-            BaseObjectCollList underbeams = PrivGetWallSetCollList(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
+            BaseObjectCollList upstanding_beams = fp(env, ObjectSearchScope.Document, null, WallType.UpstandBeam);
+            BaseObjectCollList underbeams = fp(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
 
             BaseObjectCollList beams = new BaseObjectCollList { };
-            PrivUpdateBeamObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers, beams);
+            GetAndUpdateClipSupports(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers, beams);
 
             BaseObjectCollList wallsets = new BaseObjectCollList { };
-            PrivUpdateWallSetObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers, wallsets);
+            ClipRoom(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, bearers, wallsets);
 
             #endregion
 
@@ -498,14 +499,14 @@ namespace Torvolio.CaltaRa
             // Roofs are updated first, before the elements that are clipped against the roof
             // solids.
             PrivUpdateRoofIntersections(args, bearers, false);
-            PrivUpdateUnderbeamIntersections(args, underbeams, bearers, true);
+            fq(args, underbeams, bearers, true);
             PrivUpdateCeilingIntersections(args, ceilings, null, bearers, chimneys, true);
-            PrivUpdateFloorIntersections(args, floors, upstanding_beams, chimneys, beams, bearers, true, true);
-            PrivUpdateWallIntersections(args, walls, ceilings, bearers, true);
-            PrivUpdateWallSetIntersections(args, wallsets, ceilings, bearers, beams, chimneys, true);
+            UpdateCeilingIntersection(args, floors, upstanding_beams, chimneys, beams, bearers, true, true);
+            ClipWalls(args, walls, ceilings, bearers, true);
+            ClipRoom(args, wallsets, ceilings, bearers, beams, chimneys, true);
 
-            BaseObjectCollList integrated_wallsets = PrivGetIntegratedWallSetCollList(env, wallsets);
-            PrivUpdateIntegratedWallSetIntersections(args, integrated_wallsets, ceilings, windows, chimneys, beams, bearers, true);
+            BaseObjectCollList integrated_wallsets = GetInternalCladdings(env, wallsets);
+            ClipInternalCladding(args, integrated_wallsets, ceilings, windows, chimneys, beams, bearers, true);
         }
 
         /// <summary>
@@ -582,32 +583,32 @@ namespace Torvolio.CaltaRa
 
             BaseObjectCollList roofs = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
             BaseObjectCollList walls = new BaseObjectCollList { };
-            PrivUpdateWallObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, walls);
+            CollectWallsToClip(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, walls);
 
             BaseObjectCollList ceilings = new BaseObjectCollList { };
             PrivUpdateCeilingObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, ceilings);
 
-            BaseObjectCollList floors = PrivGetFloorCollList(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs);
+            BaseObjectCollList floors = GetAndUpdateClipFloors(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs);
 
             BaseObjectCollList beams = new BaseObjectCollList { };
-            PrivUpdateBeamObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, beams);
+            GetAndUpdateClipSupports(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, beams);
 
-            BaseObjectCollList underbeams = PrivGetWallSetCollList(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
+            BaseObjectCollList underbeams = fp(env, ObjectSearchScope.Document, null, WallType.UnderBeam);
             BaseObjectCollList wallsets = new BaseObjectCollList { };
-            PrivUpdateWallSetObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, wallsets);
+            ClipRoom(env, ObjectSearchScope.Document, null, ClipObjectType.Roof, roofs, wallsets);
 
             BaseObjectCollList windows = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofWindow));
             BaseObjectCollList chimnees = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseChimney));
             PrivUpdateRoofIntersections(args, roofs, false);
-            PrivUpdateWallSetIntersections(args, wallsets, ceilings, roofs, beams, chimnees, true);
-            BaseObjectCollList integrated_wallsets = PrivGetIntegratedWallSetCollList(env, wallsets);
-            PrivUpdateIntegratedWallSetIntersections(args, integrated_wallsets, ceilings, windows, chimnees, beams, roofs, true);
+            ClipRoom(args, wallsets, ceilings, roofs, beams, chimnees, true);
+            BaseObjectCollList integrated_wallsets = GetInternalCladdings(env, wallsets);
+            ClipInternalCladding(args, integrated_wallsets, ceilings, windows, chimnees, beams, roofs, true);
 
             PrivUpdateCeilingIntersections(args, ceilings, null, roofs, null, false);
-            PrivUpdateBeamIntersections(args, beams, roofs, null, false);
-            PrivUpdateFloorIntersections(args, floors, null, null, null, roofs, false, true);
-            PrivUpdateWallIntersections(args, walls, null, roofs, false);
-            PrivUpdateUnderbeamIntersections(args, underbeams, roofs, false);
+            UpdateSupportIntersection(args, beams, roofs, null, false);
+            UpdateCeilingIntersection(args, floors, null, null, null, roofs, false, true);
+            ClipWalls(args, walls, null, roofs, false);
+            fq(args, underbeams, roofs, false);
         }
         private static void PrivUpdateRoofRootedIntersections(UpdateIntersectionArgs args, BaseRoof roof)
         {
@@ -651,7 +652,7 @@ namespace Torvolio.CaltaRa
                 if (w == null)
                     continue;
 
-                PrivUpdateWallIntersections(args, w, false, false);
+                fh(args, w, false, false);
             }
         }
 
@@ -734,34 +735,34 @@ namespace Torvolio.CaltaRa
             s.Add(ceiling);
 
             BaseObjectCollList openings = new BaseObjectCollList { };
-            PrivUpdateOpeningObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, openings);
+            GetAndUpdateClipObjects(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, openings);
 
             BaseObjectCollList roofs = new BaseObjectCollList { };
             PrivUpdateRoofObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, roofs);
 
             BaseObjectCollList chimneys = new BaseObjectCollList { };
-            PrivUpdateChimneyObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, chimneys);
+            ClipChimney(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, chimneys);
 
             BaseObjectCollList walls = new BaseObjectCollList { };
-            PrivUpdateWallObjectIntersections(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, s, walls);
+            CollectWallsToClip(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, s, walls);
 
             BaseObjectCollList beams = new BaseObjectCollList { };
-            PrivUpdateBeamObjectIntersections(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, s, beams);
+            GetAndUpdateClipSupports(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, s, beams);
 
             BaseObjectCollList wallsets = new BaseObjectCollList { };
-            PrivUpdateWallSetObjectIntersections(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, s, wallsets);
+            ClipRoom(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, s, wallsets);
 
             BaseObjectCollList windows = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofWindow));
 
             // The ceiling is clipped first, so walls, beams and wall sets are then clipped against
             // its new geometry.
             PrivUpdateCeilingIntersections(args, s, openings, roofs, chimneys, false);
-            PrivUpdateWallIntersections(args, walls, s, null, false);
-            PrivUpdateBeamIntersections(args, beams, null, s, false);
-            PrivUpdateWallSetIntersections(args, wallsets, s, roofs, beams, chimneys, true);
+            ClipWalls(args, walls, s, null, false);
+            UpdateSupportIntersection(args, beams, null, s, false);
+            ClipRoom(args, wallsets, s, roofs, beams, chimneys, true);
 
-            BaseObjectCollList integrated_wallsets = PrivGetIntegratedWallSetCollList(env, wallsets);
-            PrivUpdateIntegratedWallSetIntersections(args, integrated_wallsets, s, windows, chimneys, beams, roofs, true);
+            BaseObjectCollList integrated_wallsets = GetInternalCladdings(env, wallsets);
+            ClipInternalCladding(args, integrated_wallsets, s, windows, chimneys, beams, roofs, true);
         }
         /// <summary>
         /// Applies only to non-automatic ceilings. Walls of the current story are reclipped against
@@ -799,7 +800,7 @@ namespace Torvolio.CaltaRa
             // The single-ceiling list is replaced by all document ceilings, so walls are clipped
             // against every ceiling, not only this one.
             s = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseCeiling));
-            PrivUpdateWallIntersections(args, allwalls, s, roofs, true);
+            ClipWalls(args, allwalls, s, roofs, true);
         }
         #endregion
         #endregion

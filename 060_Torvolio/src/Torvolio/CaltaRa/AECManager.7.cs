@@ -79,7 +79,7 @@ public sealed partial class AECManager
     // Affected rooms are chosen from the footprint before any geometry is rebuilt, so the later
     // steps work on a fixed set.
     AECManager.ClipRoom(environment, ObjectSearchScope.Document, null, AECManager.ClipObjectType.Chimney, parentObject, clippedRooms);
-    AECManager.InitUpdate(args, roofs, false);
+    AECManager.PrivUpdateRoofIntersections(args, roofs, false);
     // The floor step runs before the room step.
     AECManager.UpdateCeilingIntersection(args, floors, (BaseObjectCollList) null, parentObject, (BaseObjectCollList) null, (BaseObjectCollList) null, false, true);
     AECManager.PrivUpdateCeilingIntersections(args, ceilings, (BaseObjectCollList) null, (BaseObjectCollList) null, parentObject, false);
@@ -110,7 +110,7 @@ public sealed partial class AECManager
     parentObject.Add((IBaseObject) chimney);
     BaseObjectCollList clippedRooms = new BaseObjectCollList();
     AECManager.ClipRoom(environment, ObjectSearchScope.Document, null, AECManager.ClipObjectType.Chimney, parentObject, clippedRooms);
-    AECManager.InitUpdate(args, baseObjectCollList3, false);
+    AECManager.PrivUpdateRoofIntersections(args, baseObjectCollList3, false);
     // The floor, ceiling, room and cladding steps all get the same cutter lists, so they stay
     // consistent with each other.
     AECManager.UpdateCeilingIntersection(args, objects3, baseObjectCollList2, objects, objects1, baseObjectCollList3, true, true);
@@ -166,7 +166,7 @@ public sealed partial class AECManager
                 // An empty volume would make the bounds test meaningless, so the geometry is built
                 // first.
                 if (baseRoom.VolumeSolid.IsEmpty)
-                  baseRoom.CreateGeometry();
+                  baseRoom.CreateVolumeSolid();
                 IBounds bounds1 = baseRoom.VolumeSolid.GetBounds();
                 IBounds bounds2 = roofSolid.GetBounds();
                 // Only a bounding-box overlap is tested here. Rooms that are near a roof but do
@@ -277,7 +277,7 @@ public sealed partial class AECManager
       // Rebuilding first makes the subtraction start from a fresh volume instead of one that was
       // already clipped.
       if (forceUpdate)
-        room.CreateGeometry();
+        room.CreateVolumeSolid();
       double volume = 0.0;
       if (room.VolumeSolid != null)
         volume = room.VolumeSolid.Volume();
@@ -366,11 +366,11 @@ public sealed partial class AECManager
       if (room.IsClippedByRoof() && room.Floor != null && room.Floor.FloorProps.BuildInternalCladding)
       {
         if (room.Cladding == null)
-          room.UpdateCladding();
+          room.CreateCladding();
         baseObjectCollList.Add((IBaseObject) room.Cladding);
       }
       else if (room.Cladding != null)
-        room.CleanUpOnClipping();
+        room.RemoveCladding();
     }
     return baseObjectCollList;
   }
@@ -569,7 +569,7 @@ public sealed partial class AECManager
       solidCollList1 = AECManager.PrivGetRoofSolidCollListFromActiveFoil(environment, ObjectSearchScope.Document, eRoofSolidTyp.AboveInternalCladding, true, true, true);
       solidCollList2 = AECManager.PrivGetRoofSolidCollListFromActiveFoil(environment, ObjectSearchScope.Document, eRoofSolidTyp.BelowTopSideOfIntenalCladdingLayer, true, true, true);
     }
-    AECManager.ClipInternalCladding(args, objects2, objects3, objects5, objects6, objects4, solidCollList1, solidCollList2);
+    AECManager.UpdateInternalCladdingIntersection(args, objects2, objects3, objects5, objects6, objects4, solidCollList1, solidCollList2);
   }
 
   /// <summary>
@@ -610,7 +610,7 @@ public sealed partial class AECManager
     BaseObjectCollList collection = Mutation.CollectMutatorTargets((IMutatorObject) baseSolidSubtraction);
     if (collection == null)
       return;
-    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.Geometry);
+    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.GeometryChanged);
     ((BaseObject) baseSolidSubtraction).Document.FinalizeMutationUpdate(collection, old);
   }
 
@@ -634,7 +634,7 @@ public sealed partial class AECManager
       if (baseObject is IMutatorTarget mutatorTarget && mutatorTarget.HasBeenMutated)
         baseObjectCollList.Add((IBaseObject) mutatorTarget);
     }
-    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.Mutation);
+    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.Mutate);
     // Rebuilds run between InitializeMutationUpdate and FinalizeMutationUpdate, so the update
     // covers their changes.
     foreach (IBaseObject baseObject in baseObjectCollList)

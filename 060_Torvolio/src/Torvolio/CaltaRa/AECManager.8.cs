@@ -271,7 +271,7 @@ namespace Torvolio.CaltaRa
                     bool clipAgainstRoof = true;
 
                     global::Torvolio.CaltaRa.Elements.BaseDormer dormer = wall.Parent as global::Torvolio.CaltaRa.Elements.BaseDormer;
-                    if ((dormer != null) && (dormer.DormerProperties.SecFront.WallInfo.WallGuid == wall.ObjectGuid) && (dormer.DormerProperties.SecFront.WallInfo.SupportingPointType == global::Torvolio.CaltaRa.Elements.Roof.eOutlinePointTyp.Support))
+                    if ((dormer != null) && (dormer.DormerProperties.SecFront.WallInfo.WallGuid == wall.ObjectGuid) && (dormer.DormerProperties.SecFront.WallInfo.SupportingPointType == global::Torvolio.CaltaRa.Elements.Roof.eSupportingPoint.OnCeiling))
                     {
                         clipAgainstRoof = false;
                     }
@@ -371,7 +371,7 @@ namespace Torvolio.CaltaRa
                         volumeBefore = room.VolumeSolid.Volume();
                     }
 
-                    room.UpdateVolumeName();
+                    room.CreateVolumeSolid();
 
                     global::Torvolio.CaltaRa.Model.BStory story = GetStoryFromFoil(room.Document, room.Foil);
 
@@ -765,21 +765,21 @@ namespace Torvolio.CaltaRa
             }
 
             global::Torvolio.CyCore.Collections.BaseObjectCollList allWalls = env.GetObjects(searchScope, forStory, typeof(global::Torvolio.CaltaRa.Elements.BaseWall), true);
-            global::Torvolio.CyCore.Collections.BaseObjectCollList allCeilings = GetCeilingsOnStory(env, searchScope, forStory, true);
+            global::Torvolio.CyCore.Collections.BaseObjectCollList allCeilings = PrivGetCeilingsCollList(env, searchScope, forStory, true);
             global::Torvolio.CyCore.Collections.BaseObjectCollList allFloors = env.GetObjects(searchScope, forStory, typeof(global::Torvolio.CaltaRa.Elements.BaseFloor));
             global::Torvolio.CyCore.Collections.BaseObjectCollList allBearers = env.GetObjects(searchScope, forStory, typeof(global::Torvolio.CaltaRa.Elements.BaseBearer));
             global::Torvolio.CyCore.Collections.BaseObjectCollList allSupports = env.GetObjects(searchScope, forStory, typeof(global::Torvolio.CaltaRa.Elements.BaseSupport));
             global::Torvolio.CyCore.Collections.BaseObjectCollList allRooms = env.GetObjects(searchScope, forStory, typeof(global::Torvolio.CaltaRa.Model.BRoom));
 
-            UpdateWallIntersection(args, allWalls, allCeilings, roofsInDoc, true);
-            UpdateCeilingIntersection(args, allCeilings, null, roofsInDoc, chimneyInDoc, true);
-            UpdateFloorIntersection(args, allFloors, allBearers, chimneyInDoc, allSupports, roofsInDoc, true, true);
-            UpdateBearerClipping(args, allBearers, roofsInDoc, true);
-            UpdateSupportClipping(args, allSupports, roofsInDoc, allCeilings, true);
-            UpdateRoomClipping(args, allRooms, allCeilings, roofsInDoc, allSupports, chimneyInDoc, true);
+            ClipWalls(args, allWalls, allCeilings, roofsInDoc, true);
+            PrivUpdateCeilingIntersections(args, allCeilings, null, roofsInDoc, chimneyInDoc, true);
+            UpdateCeilingIntersection(args, allFloors, allBearers, chimneyInDoc, allSupports, roofsInDoc, true, true);
+            fq(args, allBearers, roofsInDoc, true);
+            UpdateSupportIntersection(args, allSupports, roofsInDoc, allCeilings, true);
+            ClipRoom(args, allRooms, allCeilings, roofsInDoc, allSupports, chimneyInDoc, true);
 
-            global::Torvolio.CyCore.Collections.BaseObjectCollList allRoomCladdings = GetAllRoomCladdings(env, allRooms);
-            UpdateInternalCladdingIntersection(args, allRoomCladdings, allCeilings, roofWindowsInDoc, chimneyInDoc, allSupports, roofsInDoc, true);
+            global::Torvolio.CyCore.Collections.BaseObjectCollList allRoomCladdings = GetInternalCladdings(env, allRooms);
+            ClipInternalCladding(args, allRoomCladdings, allCeilings, roofWindowsInDoc, chimneyInDoc, allSupports, roofsInDoc, true);
 
             global::Torvolio.CyCore.Collections.BaseObjectCollList allStairs = env.GetObjects(searchScope, forStory, typeof(global::Torvolio.CaltaRa.Elements.BaseStair));
 
@@ -871,7 +871,7 @@ namespace Torvolio.CaltaRa
 
             UpdateCeilingIntersection(args, allWalls, ceilingInDoc, chimneyInDoc, wallRoofSolids);
             UpdateFloorIntersection(args, floorInDoc, bearersAndSlabsInDoc, chimneyInDoc, supportInDoc, wallRoofSolids);
-            UpdateRoofIntersection(args, roofsInDoc, false);
+            PrivUpdateRoofIntersections(args, roofsInDoc, false);
             UpdateWallIntersection(args, allWalls, ceilingInDoc, wallRoofSolids, wallInnerRoofSolids, ceilingRoofSolids, claddingRoofSolids);
             UpdateRoomIntersection(args, allRooms, bearersAndSlabsInDoc, ceilingInDoc, chimneyInDoc, claddingSolids);
 
@@ -886,7 +886,7 @@ namespace Torvolio.CaltaRa
                 {
                     if (room.Cladding == null)
                     {
-                        room.CreateCladdingElement();
+                        room.CreateCladding();
                     }
 
                     allRoomCladdings.Add(room.Cladding);
@@ -896,7 +896,7 @@ namespace Torvolio.CaltaRa
                     // Rooms that are no clipped by the roof anymore should get their cladding removed.
                     if (room.Cladding != null)
                     {
-                        room.RemoveCladdingElement();
+                        room.RemoveCladding();
                     }
                 }
             }

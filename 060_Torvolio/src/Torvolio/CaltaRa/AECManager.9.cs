@@ -115,11 +115,11 @@ namespace Torvolio.CaltaRa
                 Torvolio.CyCore.Application.DocManager.DocumentDeserialized += new DocumentEventHandler(DeserializedDocument);
                 Torvolio.CyCore.Application.DocManager.DocumentClosed += new DocumentEventHandler(DocumentClosed);
                 Torvolio.CyCore.Application.DocManager.ViewCreated += new ViewEventHandler(ViewCreated);
-                Document.RemovingObjects += new Document.RemoveObjectsEventHandler(RemovingObjects);
-                Document.RemovedObjects += new Document.RemoveObjectsEventHandler(RemovedObjects);
-                Document.InsertingObjects += new Document.InsertObjectsEventHandler(InsertingObjects);
-                Document.InsertedObjects += new Document.InsertObjectsEventHandler(InsertedObjects);
-                ChunkEditDialog.AddingChunkDataPages += new EventHandler(AddingChunkDataPages);
+                Document.RemovingObjects += new Document.RemoveObjectsEventHandler(Document_OnRemoveObjects);
+                Document.RemovedObjects += new Document.RemoveObjectsEventHandler(Document_OnRemovedObjects);
+                Document.InsertingObjects += new Document.InsertObjectsEventHandler(Document_OnInsertObjects);
+                Document.InsertedObjects += new Document.InsertObjectsEventHandler(Document_OnInsertedObjects);
+                ChunkEditDialog.AddingChunkDataPages += new EventHandler(Document_OnModifiedState);
             }
 
 
@@ -236,7 +236,7 @@ namespace Torvolio.CaltaRa
                 // load the default story properties
                 if (!storyProps.ReadDefaults(new CyDialogDefaultsEventArgs(storyProps, false)))
                 {
-                    storyProps.ReadDefaults(new CyDialogDefaultsEventArgs(storyProps));
+                    storyProps.ReadDefaults(new CyDialogDefaultsEventArgs(storyProps, true));
                 }
 
                 // set the default name

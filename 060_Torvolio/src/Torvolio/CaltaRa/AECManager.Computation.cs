@@ -42,37 +42,37 @@ namespace Torvolio.CaltaRa
             BaseObjectCollList clippingElements1 = new BaseObjectCollList();
             GetAndUpdateClipObjects(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, clippingElements1);
             BaseObjectCollList clippingElements2 = new BaseObjectCollList();
-            GetAndUpdateClipRoofs(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, clippingElements2);
+            PrivUpdateRoofObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, clippingElements2);
             BaseObjectCollList clippingElements3 = new BaseObjectCollList();
-            GetAndUpdateClipSupports(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, clippingElements3);
+            ClipChimney(env, ObjectSearchScope.Document, null, ClipObjectType.Ceiling, ceiling, clippingElements3);
 
             BaseObjectCollList clippingElements4 = new BaseObjectCollList();
             // In this scope the ceiling is handed in as a list. The earlier Document-scope calls
             // used the single ceiling object instead.
-            GetAndUpdateClipObjects(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, cmpList1, clippingElements4);
+            CollectWallsToClip(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, cmpList1, clippingElements4);
             BaseObjectCollList clippingElements5 = new BaseObjectCollList();
             GetAndUpdateClipSupports(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, cmpList1, clippingElements5);
             BaseObjectCollList clippingElements6 = new BaseObjectCollList();
-            GetAndUpdateClipRoofChimneys(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, cmpList1, clippingElements6);
+            ClipRoom(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Ceiling, cmpList1, clippingElements6);
 
             // Roof windows are passed on to the roof geometry update, so that roof openings are
             // kept when the roof solids are rebuilt.
             BaseObjectCollList roofWindows = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofWindow));
 
-            // The ceiling itself is clipped first, against the openings, roofs and supports found
+            // The ceiling itself is clipped first, against the openings, roofs and chimneys found
             // for it. The calls below then reclip the elements around it against the ceiling's new
             // solids.
-            UpdateCeilingIntersection(args, cmpList1, clippingElements1, clippingElements2, clippingElements3, false);
-            // Openings of the ceiling's story are clipped against the ceiling. Openings are only
-            // updated when no room is being created.
-            UpdateCeilingIntersection(args, clippingElements4, cmpList1, clippingElements2, !createRoom);
+            PrivUpdateCeilingIntersections(args, cmpList1, clippingElements1, clippingElements2, clippingElements3, false);
+            // Walls of the ceiling's story are clipped against the ceiling; they are rebuilt first
+            // only when no room is being created.
+            ClipWalls(args, clippingElements4, cmpList1, clippingElements2, !createRoom);
             UpdateSupportIntersection(args, clippingElements5, null, cmpList1, false);
-            // Chimneys of the story are clipped against the ceiling and the roofs. The roofs they
-            // touch are then collected and reclipped below.
-            UpdateRoofIntersectionWalls(args, clippingElements6, cmpList1, clippingElements2, null, null, true);
+            // Rooms of the story touched by the ceiling are clipped against it and the roofs. Their
+            // internal claddings are then collected and reclipped below.
+            ClipRoom(args, clippingElements6, cmpList1, clippingElements2, null, null, true);
 
-            BaseObjectCollList collSup = AECManager.ComputeAllIntersectingRoofs(env, clippingElements6);
-            UpdateRoofIntersectionRoofGeometries(args, collSup, cmpList1, roofWindows, null, null, clippingElements2, true);
+            BaseObjectCollList collSup = AECManager.GetInternalCladdings(env, clippingElements6);
+            ClipInternalCladding(args, collSup, cmpList1, roofWindows, null, null, clippingElements2, true);
 
             foreach (IBaseObject o in env.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseBearer)))
             {
@@ -391,7 +391,7 @@ namespace Torvolio.CaltaRa
 
             BaseObjectCollList clippingSupports = env.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseSupport));
             BaseObjectCollList clippingChimneys = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseChimney));
-            BaseObjectCollList clippingUpstandBeams = GetAndUpdateClipWalls(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
+            BaseObjectCollList clippingUpstandBeams = fp(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
 
             // Roofs are not passed here, so this path does not clip the floor against roofs,
             // unlike UpdateIntersectionElementsOfFloor.
@@ -421,9 +421,9 @@ namespace Torvolio.CaltaRa
                 BaseObjectCollList self = new BaseObjectCollList(1);
                 self.Add(floor);
 
-                BaseObjectCollList ceilings = GetCeilings(env, ObjectSearchScope.GivenObject, story, true);
+                BaseObjectCollList ceilings = PrivGetCeilingsCollList(env, ObjectSearchScope.GivenObject, story, true);
                 BaseObjectCollList roofs = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoof), true);
-                BaseObjectCollList upstandBeams = GetAndUpdateClipWalls(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
+                BaseObjectCollList upstandBeams = fp(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
                 BaseObjectCollList chimneys = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseChimney));
                 BaseObjectCollList supports = env.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseSupport));
                 BaseObjectCollList roofWindows = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofWindow));
@@ -433,10 +433,10 @@ namespace Torvolio.CaltaRa
 
                 // update intersections
                 UpdateCeilingIntersection(args, self, upstandBeams, chimneys, supports, roofs, true, true);
-                UpdateRoofIntersectionWalls(args, rooms, ceilings, roofs, supports, chimneys, true);
+                ClipRoom(args, rooms, ceilings, roofs, supports, chimneys, true);
 
-                BaseObjectCollList intersectingRoofs = AECManager.ComputeAllIntersectingRoofs(env, rooms);
-                UpdateRoofIntersectionRoofGeometries(args, intersectingRoofs, ceilings, roofWindows, chimneys, supports, roofs, true);
+                BaseObjectCollList intersectingRoofs = AECManager.GetInternalCladdings(env, rooms);
+                ClipInternalCladding(args, intersectingRoofs, ceilings, roofWindows, chimneys, supports, roofs, true);
             }
         }
 
@@ -640,12 +640,12 @@ namespace Torvolio.CaltaRa
             self.Add(support);
 
             BaseObjectCollList clippingElements1 = new BaseObjectCollList();
-            GetAndUpdateClipRoofs(env, ObjectSearchScope.Document, null, ClipObjectType.Support, support, clippingElements1);
+            PrivUpdateRoofObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Support, support, clippingElements1);
 
-            BaseObjectCollList clippingElements2 = GetCeilings(env, ObjectSearchScope.GivenObject, story, true);
+            BaseObjectCollList clippingElements2 = PrivGetCeilingsCollList(env, ObjectSearchScope.GivenObject, story, true);
             BaseObjectCollList clippingElements3 = env.GetObjects(ObjectSearchScope.GivenObject, story, typeof(BaseFloor));
             BaseObjectCollList clippingElements4 = new BaseObjectCollList();
-            GetAndUpdateClipRoofChimneys(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Support, self, clippingElements4);
+            ClipRoom(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Support, self, clippingElements4);
 
             // Supports are not rebuilt here (constructSolids is false), so the clipping works on
             // their current solids.
@@ -654,11 +654,11 @@ namespace Torvolio.CaltaRa
             // are not passed in.
             UpdateCeilingIntersection(args, clippingElements3, null, null, self, null, false, true);
 
-            UpdateRoofIntersectionWalls(args, clippingElements4, null, null, self, null, true);
+            ClipRoom(args, clippingElements4, null, null, self, null, true);
 
-            BaseObjectCollList clippingElements5 = AECManager.ComputeAllIntersectingRoofs(env, clippingElements4);
+            BaseObjectCollList clippingElements5 = AECManager.GetInternalCladdings(env, clippingElements4);
             // The final flag is false, unlike the other callers.
-            UpdateRoofIntersectionRoofGeometries(args, clippingElements5, null, null, null, self, null, false);
+            ClipInternalCladding(args, clippingElements5, null, null, null, self, null, false);
         }
 
         private static void UpdateSupportWithFoil(UpdateIntersectionArgs args, BaseSupport support, BFoil f)
@@ -690,22 +690,22 @@ namespace Torvolio.CaltaRa
             BaseObjectCollList clippingElements2 = GetAndUpdateClipFloors(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Support, clippingElements1);
 
             BaseObjectCollList clippingElements3 = new BaseObjectCollList();
-            GetAndUpdateClipRoofChimneys(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Support, clippingElements1, clippingElements3);
+            ClipRoom(env, ObjectSearchScope.GivenObject, story, ClipObjectType.Support, clippingElements1, clippingElements3);
 
-            BaseObjectCollList clippingElements4 = GetAndUpdateClipWalls(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
+            BaseObjectCollList clippingElements4 = fp(env, ObjectSearchScope.GivenObject, story, WallType.UpstandBeam);
             BaseObjectCollList clippingElements5 = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseChimney));
 
             BaseObjectCollList clippingElements6 = new BaseObjectCollList();
-            GetAndUpdateClipRoofs(env, ObjectSearchScope.Document, null, ClipObjectType.Support, support, clippingElements6);
+            PrivUpdateRoofObjectIntersections(env, ObjectSearchScope.Document, null, ClipObjectType.Support, support, clippingElements6);
 
-            BaseObjectCollList clippingElements7 = GetCeilings(env, ObjectSearchScope.GivenObject, story, true);
+            BaseObjectCollList clippingElements7 = PrivGetCeilingsCollList(env, ObjectSearchScope.GivenObject, story, true);
             BaseObjectCollList clippingElements8 = env.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofWindow));
 
             UpdateCeilingIntersection(args, clippingElements2, clippingElements4, clippingElements5, elements, clippingElements6, true, true);
-            UpdateRoofIntersectionWalls(args, clippingElements3, clippingElements7, clippingElements6, elements, clippingElements5, true);
+            ClipRoom(args, clippingElements3, clippingElements7, clippingElements6, elements, clippingElements5, true);
 
-            BaseObjectCollList clippingElements9 = AECManager.ComputeAllIntersectingRoofs(env, clippingElements3);
-            UpdateRoofIntersectionRoofGeometries(args, clippingElements9, clippingElements7, clippingElements8, clippingElements5, elements, clippingElements6, true);
+            BaseObjectCollList clippingElements9 = AECManager.GetInternalCladdings(env, clippingElements3);
+            ClipInternalCladding(args, clippingElements9, clippingElements7, clippingElements8, clippingElements5, elements, clippingElements6, true);
         }
 
         /// <summary>

@@ -24,7 +24,7 @@ namespace Torvolio.CaltaRa
 
         #region Event Handling
 
-        private sealed partial class DocumentEventHandler
+        private sealed partial class AECManagerDocumentHandling
         {
             /// <summary>
             /// Splits the objects of an insert or remove into tree elements that must be detached
@@ -158,7 +158,7 @@ namespace Torvolio.CaltaRa
                         var element = element2;
                         // Undo replay skips recording so that the undo entry does not record the
                         // same elements a second time.
-                        if (!eventArgs.FromUndo)
+                        if (!eventArgs.IsUndo)
                         {
                             if (element.Document.DocUndoManager.CurrentEntry != null)
                             {

@@ -18,6 +18,7 @@ using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.OpeningConstruction;
 using Torvolio.CaltaRa.Elements.Profile;
 using Torvolio.CaltaRa.Elements.Railing;
+using Torvolio.CaltaRa.Elements.SolidConstruction;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Elements.Wiring;
 using Torvolio.CaltaRa.Materials;

@@ -1,6 +1,11 @@
 using System;
 using System.Runtime.Serialization;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyNcStruct.CAM;
+using Torvolio.CyNcStruct.Lib3D;
+using Torvolio.CyNcStruct.NcNodeTypes;
 using Torvolio.CyNcStruct.Solids;
 using Torvolio.PrilaZo;
 
@@ -433,6 +438,590 @@ namespace Torvolio.CyNcStruct
 			}
 			return true;
 		}
+
+		#region beam nodes
+
+		// A beam node holds its placement as movements (origin at the start of the axis, x along
+		// the axis), the parameters LX (length), WY (width), HZ (height), ExB and ExE (extension
+		// before the start and after the end, set by CNC_AddCut) and one solid, the beam body,
+		// whose movements put the cross-section against the axis by the posture. Machining nodes
+		// hang below it as sub nodes with a boolean operation.
+
+		/// <summary>
+		/// A beam of rectangular cross-section placed by matrix (origin at the axis start, x along
+		/// the axis), the section set against the axis by posture and turned by rotX (radians)
+		/// about the axis. With addToTree the node is added to this node's sub nodes.
+		/// </summary>
+		public NcNode CreateBeamNode(bool addToTree, string name, Matrix34 matrix, eAxisPosture posture, double length, double width, double height, double rotX, int materialID)
+		{
+			try
+			{
+				NcNode beam = NewBeamNode(addToTree, name, matrix, length, width, height, materialID, AxisTyp.eCOMMON);
+				int fy;
+				int fz;
+				GetPostureFactors(posture, out fy, out fz);
+				SolidBrick body = new SolidBrick(beam, "BEAM", "&LX+&ExB+&ExE", "&WY", "&HZ");
+				body.MaterialID = materialID;
+				body.Movements.AddTranslation("0", (fy == 0) ? "0" : ((fy < 0) ? "-0.5*&WY" : "0.5*&WY"),
+					(fz == 0) ? "0" : ((fz < 0) ? "-0.5*&HZ" : "0.5*&HZ"));
+				if (Math.Abs(rotX) > 1e-10)
+				{
+					body.Movements.Add(new NcMovementRotation(new Vector3(rotX, 0, 0)));
+				}
+				body.Movements.AddTranslation("0.5*&LX+0.5*&ExE-0.5*&ExB", "0", "0");
+				beam.Solids.Add(body);
+				beam.ComputeMovementsAndParameter();
+				return beam;
+			}
+			catch (Exception e)
+			{
+				Logging.Log(this, e.StackTrace, LoggingType.Error);
+				return null;
+			}
+		}
+
+		public NcNode CreateBeamNode(bool addToTree, string name, Matrix34 matrix, eAxisPosture posture, double length, double width, double height, int materialID)
+		{
+			return CreateBeamNode(addToTree, name, matrix, posture, length, width, height, 0.0, materialID);
+		}
+
+		/// <summary>
+		/// A beam from p1 to p2 (see the matrix form).
+		/// </summary>
+		public NcNode CreateBeamNode(bool addToTree, string name, Vector3 p1, Vector3 p2, eAxisPosture posture, double width, double height, double rotX, int materialID)
+		{
+			return CreateBeamNode(addToTree, name, Matrix34.FromTwoPoints(p1, p2), posture, p1.GetDistanceTo(p2), width, height, rotX, materialID);
+		}
+
+		public NcNode CreateBeamNode(bool addToTree, string name, Vector3 p1, Vector3 p2, eAxisPosture posture, double width, double height, int materialID)
+		{
+			return CreateBeamNode(addToTree, name, p1, p2, posture, width, height, 0.0, materialID);
+		}
+
+		/// <summary>
+		/// A beam along the axis ray, from its origin to its end (see the matrix form).
+		/// </summary>
+		public NcNode CreateBeamNode(bool addToTree, string name, RayXYZ axis, eAxisPosture posture, double width, double height, double rotX, int materialID)
+		{
+			return CreateBeamNode(addToTree, name, axis.Org, axis.End, posture, width, height, rotX, materialID);
+		}
+
+		public NcNode CreateBeamNode(bool addToTree, string name, RayXYZ axis, eAxisPosture posture, double width, double height, int materialID)
+		{
+			return CreateBeamNode(addToTree, name, axis.Org, axis.End, posture, width, height, 0.0, materialID);
+		}
+
+		/// <summary>
+		/// A beam of the cross-section polygon (y, z) swept along the axis points (same frame as
+		/// matrix: this node's frame), placed by matrix with the given length.
+		/// </summary>
+		public NcNode CreateBeamNode(bool addToTree, string name, Matrix34 matrix, double length, Vector3List axisPoints, Poly2 crossSection, int materialID = 1)
+		{
+			try
+			{
+				if (axisPoints == null || axisPoints.Count < 2 || crossSection == null || crossSection.Points.Count < 3)
+				{
+					return null;
+				}
+				double minY = double.MaxValue, maxY = double.MinValue, minZ = double.MaxValue, maxZ = double.MinValue;
+				foreach (Vector2 p in crossSection.Points)
+				{
+					minY = Math.Min(minY, p.x);
+					maxY = Math.Max(maxY, p.x);
+					minZ = Math.Min(minZ, p.y);
+					maxZ = Math.Max(maxZ, p.y);
+				}
+				NcNode beam = NewBeamNode(addToTree, name, matrix, length, maxY - minY, maxZ - minZ, materialID, AxisTyp.eSPLINE);
+				// Offsets of the section box centre from the axis, which NcPage reads for spline axes.
+				beam.Parameter.Add(new NcPara("DeviY", 0.5 * (minY + maxY)));
+				beam.Parameter.Add(new NcPara("DeviZ", 0.5 * (minZ + maxZ)));
+				// The path is held centred on the body origin, which sits at half the length.
+				Matrix34 toLocal = matrix.Inverse() * Matrix34.Translation(-0.5 * length, 0, 0);
+				Vector3List spline = new Vector3List();
+				foreach (Vector3 p in axisPoints)
+				{
+					spline.Add(toLocal.MultPoint(p));
+				}
+				SolidPolyAlongSpline body = new SolidPolyAlongSpline(beam, "BEAM", "&LX", "&ExB", "&ExE", new NcParaCollection(), new NcParaCollection(), spline);
+				body.SetCrossPolyKoords(crossSection);
+				body.MaterialID = materialID;
+				body.Movements.AddTranslation("0.5*&LX", "0", "0");
+				beam.Solids.Add(body);
+				beam.ComputeMovementsAndParameter();
+				return beam;
+			}
+			catch (Exception e)
+			{
+				Logging.Log(this, e.StackTrace, LoggingType.Error);
+				return null;
+			}
+		}
+
+		/// <summary>
+		/// A beam of rectangular section (set against the points by posture) swept along the axis
+		/// points; see the polygon form.
+		/// </summary>
+		public NcNode CreateBeamNode(bool addToTree, string name, Matrix34 matrix, double length, Vector3List axisPoints, eAxisPosture posture, double width, double height, int materialID)
+		{
+			int fy;
+			int fz;
+			GetPostureFactors(posture, out fy, out fz);
+			double cy = fy * 0.5 * width;
+			double cz = fz * 0.5 * height;
+			Poly2 section = new Poly2();
+			// Wound clockwise in (y, z), which the sweep turns into an outward-facing body.
+			section.Points.Add(new Vector2(cy - 0.5 * width, cz - 0.5 * height));
+			section.Points.Add(new Vector2(cy - 0.5 * width, cz + 0.5 * height));
+			section.Points.Add(new Vector2(cy + 0.5 * width, cz + 0.5 * height));
+			section.Points.Add(new Vector2(cy + 0.5 * width, cz - 0.5 * height));
+			return CreateBeamNode(addToTree, name, matrix, length, axisPoints, section, materialID);
+		}
+
+		/// <summary>
+		/// A swept beam along the points (this node's frame); guide is the plan direction of the
+		/// run: the beam frame stands on it, level, at the height of the plane z = 0.
+		/// </summary>
+		public NcNode CreateBeamNode(bool addToTree, string name, RayXYZ guide, Vector3List axisPoints, Poly2 crossSection, int materialID)
+		{
+			Vector3 start = new Vector3(guide.Org.x, guide.Org.y, 0.0);
+			Vector3 end = new Vector3(guide.Org.x + guide.Dir.x, guide.Org.y + guide.Dir.y, 0.0);
+			return CreateBeamNode(addToTree, name, Matrix34.FromTwoPoints(start, end), start.GetDistanceTo(end), axisPoints, crossSection, materialID);
+		}
+
+		/// <summary>
+		/// A swept beam from the first to the last of the points (this node's frame).
+		/// </summary>
+		public NcNode CreateBeamNode(bool addToTree, string name, Vector3List axisPoints, Poly2 crossSection, int materialID)
+		{
+			if (axisPoints == null || axisPoints.Count < 2)
+			{
+				return null;
+			}
+			Vector3 start = axisPoints[0];
+			Vector3 end = axisPoints[axisPoints.Count - 1];
+			return CreateBeamNode(addToTree, name, Matrix34.FromTwoPoints(start, end), start.GetDistanceTo(end), axisPoints, crossSection, materialID);
+		}
+
+		/// <summary>
+		/// A node without solids that only groups sub nodes (and may carry a placement).
+		/// </summary>
+		public NcNode CreateLogicalNode(string name)
+		{
+			NcNode node = new NcNode(this);
+			node.Name = name;
+			node.mLogical = true;
+			mClients.Add(node);
+			return node;
+		}
+
+		/// <summary>
+		/// Places the node by matrix (this node's parent frame) in place of its movements. With
+		/// fnRecursive the parameters and matrices of the whole branch are computed again,
+		/// otherwise only this node's matrix.
+		/// </summary>
+		public void TransformCoordinates(bool fnRecursive, Matrix34 matrix)
+		{
+			mMovements.Clear();
+			AddPlacement(mMovements, matrix);
+			if (fnRecursive)
+			{
+				ComputeMovementsAndParameter();
+			}
+			else
+			{
+				mMatrix = null;
+				ComputeMatrix();
+			}
+		}
+
+		/// <summary>
+		/// A copy of the template node placed below this node at the global placement matrix
+		/// (after the template's own movements). With addToTree it is added to the sub nodes.
+		/// </summary>
+		public NcNode PlaceTemplateNode(bool addToTree, NcNode template, Matrix34 matrix)
+		{
+			if (template == null)
+			{
+				return null;
+			}
+			NcNode copy = template.Clone(this) as NcNode;
+			Matrix34 global = ComputeGlobalMatrix();
+			AddPlacement(copy.Movements, (global != null) ? matrix * global.Inverse() : matrix);
+			if (addToTree)
+			{
+				mClients.Add(copy);
+			}
+			copy.ComputeMovementsAndParameter();
+			return copy;
+		}
+
+		/// <summary>
+		/// A copy of the template laid along the ray (global): its length LX is the ray length,
+		/// turned by rotX (radians) about the ray.
+		/// </summary>
+		public NcNode PlaceTemplateNode(bool addToTree, NcNode template, RayXYZ ray, double rotX)
+		{
+			if (template == null || ray == null)
+			{
+				return null;
+			}
+			NcNode copy = PlaceTemplateNode(addToTree, template, Matrix34.RotationX(rotX) * Matrix34.FromTwoPoints(ray.Org, ray.End));
+			NcPara lx = copy.Parameter.Find("LX");
+			if (lx != null)
+			{
+				lx.mVal.dVal = ray.Dir.Length;
+				lx.mVal.cVal = null;
+				copy.ComputeMovementsAndParameter();
+			}
+			return copy;
+		}
+
+		/// <summary>
+		/// True when the point (global) lies nearer the start of the beam than its end.
+		/// </summary>
+		public bool BeamIsPointOnBegin(Vector3 point)
+		{
+			Vector3 local = ComputeGlobalMatrix().Inverse().MultPoint(point);
+			return local.x < 0.5 * GetParaDouble(0);
+		}
+
+		/// <summary>
+		/// Shortens or lengthens the beam at the end nearer the point (global) to where its axis
+		/// meets the plane, moved by distance along the plane normal. False when the axis runs
+		/// parallel to the plane or the beam would vanish.
+		/// </summary>
+		public bool BeamTrimOnPlane(Vector3 point, PlanePN plane, double distance)
+		{
+			Matrix34 global = ComputeGlobalMatrix();
+			PlanePN local = plane * global.Inverse();
+			Vector3 n = Vector3.Normalize(local.Normal);
+			if (Math.Abs(n.x) < 1e-06)
+			{
+				return false;
+			}
+			Vector3 p = local.Point + n * distance;
+			double length = GetParaDouble(0);
+			// Where the plane crosses the axis line (y = z = 0).
+			double x = p.x + (n.y * p.y + n.z * p.z) / n.x;
+			if (BeamIsPointOnBegin(point))
+			{
+				if (x >= length - 1e-06)
+				{
+					return false;
+				}
+				mMovements.Insert(new NcMovementTranslation(new Vector3(x, 0, 0)), 0);
+				SetParaDouble("LX", length - x);
+				// Sub nodes keep their place on the beam.
+				foreach (NcBaseObj client in mClients)
+				{
+					client.Movements.Add(new NcMovementTranslation(new Vector3(-x, 0, 0)));
+				}
+			}
+			else
+			{
+				if (x <= 1e-06)
+				{
+					return false;
+				}
+				SetParaDouble("LX", x);
+			}
+			return ComputeMovementsAndParameter();
+		}
+
+		/// <summary>
+		/// Takes back the end allowances given by CNC_AddCut.
+		/// </summary>
+		public void CNC_InitBeamEnds()
+		{
+			NcPara para = mParameter.Find("ExB");
+			if (para != null)
+			{
+				para.mVal.dVal = 0.0;
+			}
+			para = mParameter.Find("ExE");
+			if (para != null)
+			{
+				para.mVal.dVal = 0.0;
+			}
+			ComputeMovementsAndParameter();
+		}
+
+		/// <summary>
+		/// True for a machining node (a CNC machine type).
+		/// </summary>
+		public bool CNC_IsCutNode()
+		{
+			return mTyp > CNCMachineTyp.eBEGIN && mTyp < CNCMachineTyp.eEND;
+		}
+
+		/// <summary>
+		/// Gives the beam an allowance at its start (rl 1) or end (rl 0), as long as width and
+		/// height together, so that a saw placed there shapes the whole end even where its plane
+		/// lies beyond the beam.
+		/// </summary>
+		public void CNC_AddCut(int rl)
+		{
+			double allowance = mParameter.FindDouble("WY") + mParameter.FindDouble("HZ");
+			string name = (rl != 0) ? "ExB" : "ExE";
+			NcPara para = mParameter.Find(name);
+			if (para == null)
+			{
+				para = new NcPara(name, 0.0);
+				mParameter.Add(para);
+			}
+			para.mVal.dVal = Math.Max(para.mVal.dVal, allowance);
+			ComputeMovementsAndParameter();
+		}
+
+		/// <summary>
+		/// The saw parameters (beam frame) for cutting the beam on cut1 (moved by distance along
+		/// its normal): the end of the beam nearer refPoint (global) is cut off. With cut2 too, a
+		/// V-cut between both planes (typ concave takes the planes the other way round).
+		/// </summary>
+		public CncBasePara CNC_RequestSaw(Vector3 refPoint, PlanePN cut1, PlanePN cut2, double distance, CncSaws.eVCutTyp typ)
+		{
+			if (cut1 == null)
+			{
+				return null;
+			}
+			Matrix34 toLocal = ComputeGlobalMatrix().Inverse();
+			Vector3 refLocal = toLocal.MultPoint(refPoint);
+			double length = GetParaDouble(0);
+			double width = mParameter.FindDouble("WY");
+			double height = mParameter.FindDouble("HZ");
+			Vector3 centre = GetSectionCentre();
+			int rl = (refLocal.x < 0.5 * length) ? 1 : 0;
+			PlanePN plane1 = PlaneTowardsEnd(cut1 * toLocal, rl);
+			plane1.InParallelDisplace(distance);
+			if (cut2 == null)
+			{
+				Vector3 n = plane1.Normal;
+				// The point where the plane crosses the section centre line (or, for a plane along
+				// the beam, the one below the reference point).
+				Vector3 b = new Vector3(refLocal.x, centre.y, centre.z);
+				if (Math.Abs(n.x) > 1e-06)
+				{
+					b.x = plane1.Point.x + (n.y * (plane1.Point.y - centre.y) + n.z * (plane1.Point.z - centre.z)) / n.x;
+				}
+				Vector3 q = b - n * Vector3.DotProduct(n, b - plane1.Point);
+				// The saw body is built for the unmirrored side and mirrored in x for rl 1.
+				Vector3 m = (rl != 0) ? new Vector3(-n.x, n.y, n.z) : n;
+				CncSaws.ParaSawCut saw = new CncSaws.ParaSawCut();
+				saw.RL = rl;
+				saw.Length = q.x;
+				saw.crossY = q.y + 0.5 * width;
+				saw.crossZ = 0.5 * height - q.z;
+				saw.bevel = Math.Acos(Math.Max(-1.0, Math.Min(1.0, -m.y))) * 180.0 / Math.PI;
+				saw.angle = Math.Atan2(m.x, m.z) * 180.0 / Math.PI;
+				return saw;
+			}
+			PlanePN plane2 = PlaneTowardsEnd(cut2 * toLocal, rl);
+			plane2.InParallelDisplace(distance);
+			Vector3 dir = Vector3.CrossProduct(plane1.Normal, plane2.Normal);
+			if (dir.Length < 1e-06)
+			{
+				return new CncBasePara("CNC_RequestSaw: the cut planes are parallel");
+			}
+			// The V axis point: both planes meet on the line through it.
+			RayXYZ axis = RayXYZ.GetInterRay(plane1, plane2);
+			if (axis == null)
+			{
+				return new CncBasePara("CNC_RequestSaw: the cut planes do not meet");
+			}
+			Vector3 org = axis.Org;
+			// The cut body is built for the start end and mirrored in x for the end (rl 0).
+			Vector3 n1 = (rl == 0) ? new Vector3(-plane1.Normal.x, plane1.Normal.y, plane1.Normal.z) : plane1.Normal;
+			Vector3 n2 = (rl == 0) ? new Vector3(-plane2.Normal.x, plane2.Normal.y, plane2.Normal.z) : plane2.Normal;
+			bool firstLeft = (n1.y >= n2.y) != (typ == CncSaws.eVCutTyp.concave);
+			Vector3 left = firstLeft ? n1 : n2;
+			Vector3 right = firstLeft ? n2 : n1;
+			CncSaws.ParaVCut vcut = new CncSaws.ParaVCut();
+			vcut.RL = rl;
+			vcut.refPage = eRefPageTyp.eBottom;
+			// The V body stands at the top right edge of the section above the bottom page.
+			vcut.Length = org.x;
+			vcut.crossY = org.y - centre.y + 0.5 * width;
+			vcut.crossZ = org.z - centre.z - 0.5 * height;
+			// New_V_Cut hands anR and piR to the left plane of the V body, anL and piL to its right.
+			vcut.piR = Math.Acos(Math.Max(-1.0, Math.Min(1.0, left.y))) * 180.0 / Math.PI;
+			vcut.anR = Math.Atan2(-left.x, left.z) * 180.0 / Math.PI;
+			vcut.piL = Math.Acos(Math.Max(-1.0, Math.Min(1.0, -right.y))) * 180.0 / Math.PI;
+			vcut.anL = Math.Atan2(-right.x, right.z) * 180.0 / Math.PI;
+			return vcut;
+		}
+
+		/// <summary>
+		/// The parameters of a valley or hip ridge cut of the beam's top by the two roof planes (or
+		/// one): the cut runs along the beam through where the planes meet above refPoint. Valley
+		/// rafters and boards and valley metal get a groove, other beams a ridge.
+		/// </summary>
+		public CncBasePara CNC_RequestSawValleyHipRidge(Vector3 refPoint, PlanePN target1, PlanePN target2)
+		{
+			if (target1 == null)
+			{
+				return null;
+			}
+			Matrix34 toLocal = ComputeGlobalMatrix().Inverse();
+			Vector3 refLocal = toLocal.MultPoint(refPoint);
+			double width = mParameter.FindDouble("WY");
+			double height = mParameter.FindDouble("HZ");
+			Vector3 centre = GetSectionCentre();
+			PlanePN p1 = target1 * toLocal;
+			PlanePN p2 = (target2 != null) ? target2 * toLocal : p1;
+			// Slopes across the beam (dz/dy) of both planes.
+			double s1 = -p1.Normal.y / p1.Normal.z;
+			double s2 = -p2.Normal.y / p2.Normal.z;
+			if (double.IsNaN(s1) || double.IsInfinity(s1) || double.IsNaN(s2) || double.IsInfinity(s2))
+			{
+				return new CncBasePara("CNC_RequestSawValleyHipRidge: a plane stands upright to the beam");
+			}
+			// The ridge (or groove) line above the reference point, where the planes meet.
+			double y = centre.y;
+			if (Math.Abs(s1 - s2) > 1e-08)
+			{
+				double z1 = PlaneHeight(p1, refLocal.x, 0.0);
+				double z2 = PlaneHeight(p2, refLocal.x, 0.0);
+				y = (z2 - z1) / (s1 - s2);
+			}
+			double z = PlaneHeight(p1, refLocal.x, y);
+			bool valley = mTyp == AxisTyp.Timber.eVALLEYRAFTER || mTyp == AxisTyp.Timber.eVALLEYBOARD
+				|| mTyp == AxisTyp.Timber.eCURVEDVALLEYBOARD || mTyp == AxisTyp.RoofDetails.eVALLEY_METAL;
+			CncSaws.ParaValleyRidgeCut cut = new CncSaws.ParaValleyRidgeCut();
+			cut.typ = valley ? CncSaws.eValleyRidgeCutTyp.valley : CncSaws.eValleyRidgeCutTyp.hipRidge;
+			cut.refPage = eRefPageTyp.eTop;
+			cut.range = 0;
+			cut.Length = refLocal.x;
+			cut.crossY = centre.y + 0.5 * width - y;
+			cut.height = z - (centre.z - 0.5 * height);
+			// On the top page the left pitch (angle2) faces the beam's right side (-y).
+			double sRight = valley ? Math.Min(s1, s2) : Math.Max(s1, s2);
+			double sLeft = valley ? Math.Max(s1, s2) : Math.Min(s1, s2);
+			cut.angle2 = Math.Atan(sRight) * 180.0 / Math.PI;
+			cut.angle1 = -Math.Atan(sLeft) * 180.0 / Math.PI;
+			if (valley)
+			{
+				cut.angle2 = -cut.angle2;
+				cut.angle1 = -cut.angle1;
+			}
+			return cut;
+		}
+
+		/// <summary>
+		/// The new beam node: name, material, type, the parameters LX, WY, HZ, ExB, ExE (in this
+		/// order, read by index elsewhere) and the placement.
+		/// </summary>
+		private NcNode NewBeamNode(bool addToTree, string name, Matrix34 matrix, double length, double width, double height, int materialID, int typ)
+		{
+			NcNode beam = new NcNode(this);
+			beam.Name = name;
+			beam.MaterialID = materialID;
+			beam.Typ = typ;
+			beam.Parameter.Add(new NcPara("LX", length));
+			beam.Parameter.Add(new NcPara("WY", width));
+			beam.Parameter.Add(new NcPara("HZ", height));
+			beam.Parameter.Add(new NcPara("ExB", 0.0));
+			beam.Parameter.Add(new NcPara("ExE", 0.0));
+			AddPlacement(beam.Movements, matrix);
+			if (addToTree)
+			{
+				mClients.Add(beam);
+			}
+			return beam;
+		}
+
+		/// <summary>
+		/// Side of the section centre from the axis for a posture (-1, 0, 1 half widths in y and
+		/// half heights in z): the posture names the point of the section (left is +y, top is +z)
+		/// that lies on the axis.
+		/// </summary>
+		private static void GetPostureFactors(eAxisPosture posture, out int fy, out int fz)
+		{
+			fy = 0;
+			fz = 0;
+			switch (posture)
+			{
+				case eAxisPosture.eTopLeft: fy = -1; fz = -1; break;
+				case eAxisPosture.eTopMiddle: fz = -1; break;
+				case eAxisPosture.eTopRight: fy = 1; fz = -1; break;
+				case eAxisPosture.eBottomLeft: fy = -1; fz = 1; break;
+				case eAxisPosture.eBottomMiddle: fz = 1; break;
+				case eAxisPosture.eBottomRight: fy = 1; fz = 1; break;
+				case eAxisPosture.eLeftMiddle: fy = -1; break;
+				case eAxisPosture.eRightMiddle: fy = 1; break;
+			}
+		}
+
+		/// <summary>
+		/// The centre of the beam's section in the beam frame (y, z of the body's placement).
+		/// </summary>
+		private Vector3 GetSectionCentre()
+		{
+			NcBaseSolid body = GetSolid(0);
+			if (body == null || body.Matrix == null)
+			{
+				return new Vector3();
+			}
+			return new Vector3(0, body.Matrix.Origin.y, body.Matrix.Origin.z);
+		}
+
+		/// <summary>
+		/// The plane (beam frame) with its unit normal turned towards the beam end that is cut
+		/// off: the start for rl 1, the end for rl 0.
+		/// </summary>
+		private static PlanePN PlaneTowardsEnd(PlanePN plane, int rl)
+		{
+			Vector3 n = Vector3.Normalize(plane.Normal);
+			if ((rl != 0 && n.x > 0) || (rl == 0 && n.x < 0))
+			{
+				n = n * -1.0;
+			}
+			return new PlanePN(plane.Point, n);
+		}
+
+		/// <summary>
+		/// Height z of the plane at (x, y).
+		/// </summary>
+		private static double PlaneHeight(PlanePN plane, double x, double y)
+		{
+			Vector3 n = plane.Normal;
+			Vector3 p = plane.Point;
+			return p.z - (n.x * (x - p.x) + n.y * (y - p.y)) / n.z;
+		}
+
+		/// <summary>
+		/// Adds movements that give the rigid placement matrix: rotations about x, y and z (applied
+		/// in that order) and then the translation.
+		/// </summary>
+		private static void AddPlacement(NcMovementCollection movements, Matrix34 matrix)
+		{
+			if (matrix == null)
+			{
+				return;
+			}
+			double rx;
+			double ry;
+			double rz;
+			double sy = -matrix[2, 0];
+			if (Math.Abs(sy) < 1.0 - 1e-12)
+			{
+				ry = Math.Asin(sy);
+				rx = Math.Atan2(matrix[2, 1], matrix[2, 2]);
+				rz = Math.Atan2(matrix[1, 0], matrix[0, 0]);
+			}
+			else
+			{
+				ry = (sy > 0) ? 0.5 * Math.PI : -0.5 * Math.PI;
+				rx = Math.Atan2(-matrix[1, 2], matrix[1, 1]);
+				rz = 0.0;
+			}
+			if (Math.Abs(rx) > 1e-12 || Math.Abs(ry) > 1e-12 || Math.Abs(rz) > 1e-12)
+			{
+				movements.Add(new NcMovementRotation(new Vector3(rx, ry, rz)));
+			}
+			movements.Add(new NcMovementTranslation(new Vector3(matrix.Origin)));
+		}
+
+		#endregion
 
 		/// <summary>
 		/// A hub holds its body untransformed: its own matrix is dropped.

@@ -827,7 +827,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         if (tree == null)
         {
           tree = new NcTree();
-          Bough = tree.Root.AddClient(Bough);
+          Bough = tree.Root.InsertBough(Bough);
         }
 
         NcBaseObj n = Bough;

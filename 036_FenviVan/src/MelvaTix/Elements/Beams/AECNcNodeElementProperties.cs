@@ -43,7 +43,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		{
 			// Starts with a fresh single-node tree holding the same defaults that ReadDefaults
 			// falls back to: length 1.0, width 0.1, height 0.2.
-			mNode = new NcTree().Root.CreateBeamNode(true, "", new Matrix34(), eAxisPosture.CENTER, 1.0, 0.1, 0.2, 1);
+			mNode = new NcTree().Root.CreateBeamNode(true, "", new Matrix34(), eAxisPosture.eCenter, 1.0, 0.1, 0.2, 1);
 
 			// create default materials only if dialog for this element is opened
 			if (createDefaultMaterials)
@@ -62,7 +62,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			// Copies only the flag and leaves the node alone, because the given ncNode is added as
 			// the node of a new tree instead.
 			InternalCopyDataFromSource(this, source, false);
-			mNode = new NcTree().Root.AddClient(ncNode);
+			mNode = new NcTree().Root.InsertBough(ncNode);
 		}
 
 		~AECNcNodeElementProperties()
@@ -100,7 +100,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			// A null source node leaves the destination node unchanged instead of clearing it.
 			if (copyNodes && source.mNode != null)
 			{
-				destination.mNode = source.mNode.Clone() as NcNode;
+				destination.mNode = source.mNode.Clone(null) as NcNode;
 				AECEvents.FireOnCreateBoxElement(destination, new AECEventArgs(source.mNode.boxObject));
 			}
 		}

@@ -12,7 +12,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.CAM.CncSaws;
+using Torvolio.CyNcStruct.CAM;
 using Torvolio.CySolid;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;

@@ -126,7 +126,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
               buffElem.Document = doc;
               Torvolio.CyNcStruct.NcTree ncTree = new Torvolio.CyNcStruct.NcTree();
               // A new tree is made per beam, so no two beams share a root.
-              elem.Bough = ncTree.Root.AddClient(buffElem.Bough);
+              elem.Bough = ncTree.Root.InsertBough(buffElem.Bough);
               elem.SetManuel(ComponentManuelFlags.geometrical);
               elem.CallUpdateModifiedObjectChanged();
             }
@@ -174,7 +174,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
               elem.Document = doc; // document might be empty if elem is a "stand-alone"-instance.
               buffElem.Document = doc;
               Torvolio.CyNcStruct.NcTree ncTree = new Torvolio.CyNcStruct.NcTree();
-              elem.Bough = ncTree.Root.AddClient(buffElem.Bough);
+              elem.Bough = ncTree.Root.InsertBough(buffElem.Bough);
               elem.SetManuel(ComponentManuelFlags.geometrical);
               elem.CallUpdateModifiedObjectChanged();
             }

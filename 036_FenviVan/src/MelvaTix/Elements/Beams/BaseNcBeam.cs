@@ -18,7 +18,7 @@ using Torvolio.CyMath.Enums;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Interfaces;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.CAM.CncSaws;
+using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyRoof.Elements;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;

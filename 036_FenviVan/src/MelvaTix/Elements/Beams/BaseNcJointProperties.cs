@@ -75,7 +75,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             _Copy(this, source, false);
 
             NcTree tree = new NcTree();
-            this.mNode = tree.Root.AddClient(ncNode);
+            this.mNode = tree.Root.InsertBough(ncNode);
         }
 
 
@@ -115,7 +115,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             // With copyNcNode false, or a null source node, the target keeps its current node.
             if (copyNcNode && src.mNode != null)
-                target.mNode = src.mNode.Clone() as NcNode;
+                target.mNode = src.mNode.Clone(null) as NcNode;
         }
 
         /// <summary>

@@ -373,7 +373,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 if (tree == null)
                 {
                     tree = new NcTree();
-                    this.Bough = tree.Root.AddClient(this.Bough);
+                    this.Bough = tree.Root.InsertBough(this.Bough);
                 }
 
                 // The cross-section is refreshed before WY and HZ are written, so both parameters

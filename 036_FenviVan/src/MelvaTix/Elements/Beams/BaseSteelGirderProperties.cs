@@ -66,7 +66,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 if (bStdGirder1!=null)
                 {
                     (this.Parent as BaseSteelGirder).Bough =
-                        (bStdGirder1 as BaseSteelGirder).Bough.Clone() as NcNode;
+                        (bStdGirder1 as BaseSteelGirder).Bough.Clone(null) as NcNode;
                 }
             }
         }

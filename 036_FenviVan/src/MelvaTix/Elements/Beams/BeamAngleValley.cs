@@ -384,7 +384,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     {
       // The page is built without geometry features, so the rafter length it gives is the plain
       // length.
-      NcPage page = new NcPage(Bough, eRefPageTyp.None, true);// Calculate general rafter length without geometry features
+      NcPage page = new NcPage(Bough, eRefPageTyp.eNULL, true);// Calculate general rafter length without geometry features
 
       NcNode rafterElem = null;
       foreach (NcNode elem in Bough.Clients)
@@ -1006,7 +1006,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 if (NcRoot != null)
                 {
                   NcTree theTree = new NcTree();
-                  testBeam.Bough = theTree.Root.AddClient(NcRoot);
+                  testBeam.Bough = theTree.Root.InsertBough(NcRoot);
 
                   // add translation to allow coordinates in building coordinates
                   testBeam.Bough.Movements.Add(new NcMovementTranslation(new Vector3(0.0, 0.0, aRoof.GetLevelZ())));

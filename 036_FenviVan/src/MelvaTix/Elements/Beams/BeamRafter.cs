@@ -442,7 +442,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
                         NcTree tree = new NcTree();
                         // The new node goes into a fresh tree and replaces the bough.
-                        Bough = tree.Root.AddClient( node );
+                        Bough = tree.Root.InsertBough( node );
                     }
                 }
             }

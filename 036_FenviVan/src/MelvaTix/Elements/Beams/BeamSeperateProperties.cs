@@ -82,8 +82,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 NcPage[] ncPageArray = new NcPage[4]
                 {
             new NcPage(tag1.Parent, eRefPageTyp.END),
-            new NcPage(tag1.Parent, eRefPageTyp.RIGHT),
-            new NcPage(tag1.Parent, eRefPageTyp.LEFT),
+            new NcPage(tag1.Parent, eRefPageTyp.eRight),
+            new NcPage(tag1.Parent, eRefPageTyp.eLeft),
             new NcPage(tag1.Parent, eRefPageTyp.START)
                 };
                 // Picks, among the crossing beam's END, RIGHT, LEFT and START pages, the one whose
@@ -160,7 +160,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     else
                     {
                         NcPage tag = ray.Tag as NcPage;
-                        NcNode ncNode = tag.Parent.Clone() as NcNode;
+                        NcNode ncNode = tag.Parent.Clone(null) as NcNode;
                         ncNode.ComputeMovementsAndParameter();
                         // Without a face plane the saw falls back to a plane square to the span
                         // through the span end point.
@@ -306,7 +306,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     // Each ray carries its NcPage in Tag. GetEndPlane relies on this to reach the
                     // crossing beam's faces.
-                    NcPage pg = new NcPage(((AECNcNodeElement)obj).Bough, eRefPageTyp.UNKNOWN);
+                    NcPage pg = new NcPage(((AECNcNodeElement)obj).Bough, eRefPageTyp.eNULL);
                     RayXYZ rayXyz = pg.GetRay(0.0, 0.0);
                     rayXyz.Tag = pg;
                     cuttingRays.Add(rayXyz);
@@ -317,7 +317,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     AECNcNodeElement aecNcNodeElement;
                     if ((aecNcNodeElement = baseObject as AECNcNodeElement) != null)
                     {
-                        NcPage pg = new NcPage(aecNcNodeElement.Bough, eRefPageTyp.UNKNOWN);
+                        NcPage pg = new NcPage(aecNcNodeElement.Bough, eRefPageTyp.eNULL);
                         RayXYZ rayXyz = pg.GetRay(0.0, 0.0);
                         rayXyz.Tag = pg;
                         seperatingRays.Add(rayXyz);

@@ -648,7 +648,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                         disableAllViewMans = BatiUtils.GetDisableAllViewMans(document);
                         baseRoofShape.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
                         NcTree ncTree = new NcTree();
-                        beamValleyBoard.Bough = ncTree.Root.AddClient(ncNode);
+                        beamValleyBoard.Bough = ncTree.Root.InsertBough(ncNode);
                         // The node is built in roof coordinates, so it is raised by the shape's
                         // level height.
                         beamValleyBoard.Bough.Movements.Add(new NcMovementTranslation(new Torvolio.CyMath.Vector3(0.0, 0.0, baseRoofShape.GetLevelZ())));

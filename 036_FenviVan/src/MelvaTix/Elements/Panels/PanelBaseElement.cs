@@ -495,7 +495,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 NcTree nct = Bough.GetParentTree() as NcTree;
                 if (nct == null) {
                     nct = new NcTree();
-                    Bough = nct.Root.AddClient(this.Bough);
+                    Bough = nct.Root.InsertBough(this.Bough);
                 }
                 UpdateSolidGeometry();
                 NcBaseObj bough = this.Bough;
@@ -579,7 +579,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                                     axis.Add(pkt_base.MultPoint(new Vector3(-ext + pkt_len, 0, 0)));
 
                                     NcNode pkt1 = nc_bough.CreateBeamNode(true, "CNC_POLY", pkt_base, pkt_len, axis, pkt_poly);
-                                    pkt1.BooleanOperation = eBooleanOperation.eMin;
+                                    pkt1.BooleanOperation = eBooleanOperation.eDifference;
                                     pkt1.Typ = 9501;
                                 }
                             }

@@ -907,13 +907,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         NcTree nc = new NcTree();
                         // The rafter gets a new tree whose root holds the ray's node, so the
                         // reused beam takes over the new geometry.
-                        rafter.Bough = nc.Root.AddClient(item.ncNode);
+                        rafter.Bough = nc.Root.InsertBough(item.ncNode);
                         item.parentBeam = rafter;
                     }
                     else 
                     {
                         NcTree nc = new NcTree();
-                        rafter.Bough = nc.Root.AddClient(item.ncNode);
+                        rafter.Bough = nc.Root.InsertBough(item.ncNode);
                     }
                     
                     origunalCollectionRafterClone.Remove(rafter);                  

@@ -500,7 +500,7 @@ namespace DortaRo.Elements.BarElements
                 if (tree == null)
                 {
                     tree = new NcTree();
-                    Bough = tree.Root.AddClient(Bough);
+                    Bough = tree.Root.InsertBough(Bough);
                 }
 
                 NcNode mNode = Bough;

@@ -56,7 +56,7 @@ namespace Torvolio.CaltaRa.Mirror
 							}
 						}
 					}
-					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Move, Torvolio.CyCore.ResourceHelper.GetString("strInsertMirroredObject"));
+					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Moved, Torvolio.CyCore.ResourceHelper.GetString("strInsertMirroredObject"));
 					if (!atAxis)
 					{
 						// The mirrored copies, including children, go to the copy buffer and are
@@ -78,7 +78,7 @@ namespace Torvolio.CaltaRa.Mirror
 								bConstructionalElement.ConstructSolidGeometry();
 							}
 						}
-						document.Insert(baseObjectCollList, objects[0].Foil, Document.UndoMode.Normal);
+						document.Insert(baseObjectCollList, objects[0].Foil, Document.UndoMode.CreateItem);
 					}
 					document.DocUndoManager.CloseEntry();
 				}

@@ -2530,7 +2530,7 @@ namespace Torvolio.CaltaRa.Elements
         valueString = Util.Round(value, 3).ToString("0.000");
 
       Font font = new Font("Arial", (float)3);
-      Graphics g = viewMap.ViewControl.CreateGraphics();
+      Graphics g = viewMap.ViewForm.CreateGraphics();
       bool guiPoints = false;
 
       Torvolio.CyCore.V2D.V2DText.GetTextBoxDIN(g, font, valueString, ref textHeight, ref textWidth, false);

@@ -110,7 +110,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // Changes that touch only movable properties never alter the railing geometry, so no
             // rebuild is offered for them.
-            if (modification.AnyFlagsSet(Modifications.AssignProperties))
+            if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties))
                 return false;
             return true;
         }
@@ -1881,7 +1881,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public bool IsModifiableBy(ReshapeModifications modification)
         {
-            if (modification.AnyFlagsSet(ReshapeModifications.Move |
+            if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, ReshapeModifications.Move |
                                          ReshapeModifications.Move))
                 return true;
 

@@ -437,7 +437,7 @@ namespace Torvolio.CaltaRa.Elements
 			// Winding is set to Invalid, a value the polygon is left with.
 			poly.Winding = WindingRule.None;
 
-			if (!NearUtil.NearZero(refNormalRotation))
+			if (!Util.NearZero(refNormalRotation))
 				poly.Rotate(refNormalRotation);
 
 			// The contour lies in the XZ plane of the element and is then tilted about X by the
@@ -569,7 +569,7 @@ namespace Torvolio.CaltaRa.Elements
 			double height = this.Height;
 
 			// A window with zero width or height offers no snap corners.
-			if (NearUtil.NearZero(width) || NearUtil.NearZero(height))
+			if (Util.NearZero(width) || Util.NearZero(height))
 				return false;
 
 			// The four corners in element space, centred on the insertion point, in order bottom

@@ -1208,7 +1208,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public virtual SnapOptions SnapOptions
         {
-            get { return SnapOptions.NoSnap; }
+            get { return SnapOptions.None; }
         }
 
         public Vector3List RestrictedDirs

@@ -739,7 +739,7 @@ namespace Torvolio.CaltaRa.Elements {
         /// </summary>
         public SnapOptions SnapOptions {
             get {
-                return SnapOptions.Geometry;
+                return SnapOptions.OnExtents;
             }
         }
 

@@ -23,6 +23,7 @@ namespace Torvolio.CaltaRa.Elements
     using System.Collections.Generic;
     using System.Windows.Forms;
     using AxisType = global::Torvolio.CyMath.Util.AxisType;
+    using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
     [Serializable]
     [ClassVersion(4)]
@@ -1257,7 +1258,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             get
             {
-                return SnapOptions.Geo;
+                return SnapOptions.OnExtents;
             }
         }
 

@@ -485,7 +485,7 @@ namespace Torvolio.CaltaRa.Elements
 			BStory story = parentNode as BStory;
 			if(story == null)
 			{
-				AECEnvironment environment = AECManager.GetEnvironment(doc);
+				Model.BEnvironment environment = AECManager.GetEnvironment(doc);
 				story = environment.CurrentBuilding.CurrentStory;
 			}
 			

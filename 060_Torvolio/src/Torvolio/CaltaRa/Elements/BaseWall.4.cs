@@ -389,7 +389,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 		  //
 		  // get visu material for first side
 		  //
-		  foreach(CaltaRa.Elements.Wall.WallSegment seg in wallSides[(int)Wall.Wall.WallFace.Left].Segments)
+		  foreach(CaltaRa.Elements.Wall.WallSegment seg in wallSides[(int)WallFaceLocation.Left].Segments)
 		  {
 			if (seg.MatID < props.Materials.Count)
 			{
@@ -411,7 +411,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 		  //
 		  // get visu material for second side
 		  //
-		  foreach(CaltaRa.Elements.Wall.WallSegment seg in wallSides[(int)Wall.Wall.WallFace.Right].Segments)
+		  foreach(CaltaRa.Elements.Wall.WallSegment seg in wallSides[(int)WallFaceLocation.Right].Segments)
 		  {
 			if (seg.MatID < props.Materials.Count)
 			{

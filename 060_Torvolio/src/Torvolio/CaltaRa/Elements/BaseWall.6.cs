@@ -25,14 +25,14 @@ namespace Torvolio.CaltaRa.Elements
   public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureIntersectionLinesProvider, IVolumeProvider, IAreaProvider, IChooseTargetOptionsProvider, ICustomTaskProvider, IReshapeable, ISnapable
   {
     /// <summary>
-    /// Null args or reset puts bpj back to Top and clears bpk; otherwise the pick is only handled
+    /// Null args or reset puts selectedWallFace back to Top and clears bpk; otherwise the pick is only handled
     /// when this wall is the picked object.
     /// </summary>
     internal void UpdatePickedFace( SelectObjectEventArgs args, bool reset )
     {
       if( args == null || reset )
       {
-        bpj = WallFaceLocation.Top;
+        selectedWallFace = WallFaceLocation.Top;
         bpk = null;
         return;
       }
@@ -63,11 +63,11 @@ namespace Torvolio.CaltaRa.Elements
         double leftDistance = leftEdge.GetDistanceTo( args.BangPoint );
         // Left is the default, so a pick exactly halfway between the two edges counts as the left
         // face.
-        bpj = WallFaceLocation.Left;
+        selectedWallFace = WallFaceLocation.Left;
         WallSideType sideType = WallSideType.Left;
         if( rightDistance < leftDistance )
         {
-          bpj = WallFaceLocation.Right;
+          selectedWallFace = WallFaceLocation.Right;
           sideType = WallSideType.Right;
         }
 
@@ -123,7 +123,7 @@ namespace Torvolio.CaltaRa.Elements
           }
           if( rightHitDistance <= leftHitDistance )
           {
-            bpj = WallFaceLocation.Right;
+            selectedWallFace = WallFaceLocation.Right;
             // The 3D hit is projected to XY and matched against the side's segments. If it lies on
             // none of them, bpk is left unchanged.
             Vector2 hitPoint = new Vector2( rightHit.Intersection3 );
@@ -138,7 +138,7 @@ namespace Torvolio.CaltaRa.Elements
           }
           else
           {
-            bpj = WallFaceLocation.Left;
+            selectedWallFace = WallFaceLocation.Left;
             Vector2 hitPoint = new Vector2( leftHit.Intersection3 );
             foreach( WallSegment segment in wallSides[2].Segments )
             {

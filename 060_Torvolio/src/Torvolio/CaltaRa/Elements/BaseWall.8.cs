@@ -35,6 +35,8 @@ using System.Linq;
 using System.Runtime.Serialization;
 using System.Text;
 using System.Windows.Forms;
+using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
+using Util = Torvolio.CyMath.Util;
 
 /// <summary>
 /// Baseclass for interior, exterior and party walls
@@ -315,16 +317,16 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
             ((AECMaterial)mat).UpdateVisuMaterials(visualizationMaterials);
         }
 
-        if (fixedIntersectedWallBeginningGuid != Guid.Empty)
+        if (beginningWallGuid != Guid.Empty)
         {
             // The GUIDs saved in GetObjectData are turned back into wall references. A GUID that
             // cannot be found, or that is not a wall, gives null.
-            fixedInterectdWallBeginning = Document.FindBaseObjectByGuid(fixedIntersectedWallBeginningGuid) as BaseWall;
+            beginningWall = Document.FindBaseObjectByGuid(beginningWallGuid) as BaseWall;
         }
 
-        if (fixedIntersectedWallEndGuid != Guid.Empty)
+        if (endingWallGuid != Guid.Empty)
         {
-            fixedInterectdWallEnd = Document.FindBaseObjectByGuid(fixedIntersectedWallEndGuid) as BaseWall;
+            endingWall = Document.FindBaseObjectByGuid(endingWallGuid) as BaseWall;
         }
     }
 
@@ -870,7 +872,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         // The inner material IDs are refreshed right before they are written, so they match the
         // current materials.
         FillInnerMaterialIDs();
-        info.AddValue("InnerMatIDs", innerMatIDs);
+        info.AddValue("InnerMatIDs", bpe);
 
         // The plan outlines are written only when saving as a group. Otherwise they are rebuilt
         // from the center line after loading.
@@ -906,8 +908,8 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
 
         // Manual referencing should be avoided because ids are not robust when a object is deleted
         // For now this is done for compatibility
-        info.AddValue("FixedIntersectedWallBeginning", fixedInterectdWallBeginning != null ? fixedInterectdWallBeginning.ObjectGuid : Guid.Empty);
-        info.AddValue("FixedIntersectedWallEnd", fixedInterectdWallEnd != null ? fixedInterectdWallEnd.ObjectGuid : Guid.Empty);
+        info.AddValue("FixedIntersectedWallBeginning", beginningWall != null ? beginningWall.ObjectGuid : Guid.Empty);
+        info.AddValue("FixedIntersectedWallEnd", endingWall != null ? endingWall.ObjectGuid : Guid.Empty);
     }
 
     #endregion

@@ -73,6 +73,38 @@ namespace Torvolio.CaltaRa.Elements
 		private bool isRebuilding;
 		private BaseLayoutProperties layoutProperties;
 		private double[] prevLineSpacings;
+		// the inner material ids of the wall (serialized as InnerMatIDs)
+		private ArrayList bpe;
+		// the anchor points (bottom and top corners, centre-line ends, midpoints) and the measure intersection lines
+		private Vector3List bpg = new Vector3List();
+		private Line3List bph = new Line3List();
+		// the hull solid of the wall (ConstructHullSolid)
+		private Solid bpi;
+		// the segment picked on a wall side (the only selectable one while set)
+		private WallSegment bpk;
+		// whether the geometry changed, whether the top view edges are shown, whether the wall is disposed
+		private bool bpl;
+		private bool bpq;
+		private bool bps;
+		// the corner of the top view outline the anchor points start at
+		private int bpr;
+		// the side buttons of the selected wall: whether they are shown and which side (0 left, 1 right) is active
+		private bool bpx;
+		private int bpb;
+		// the line and fill properties of the top view helpers
+		private LineProperties bpt = new LineProperties();
+		private FillProperties bpu = new FillProperties();
+		// read from a file written as a member of an object group; pending updates
+		private bool bpv;
+		private bool bpw;
+		// whether a property change forces the joins to be updated
+		private bool forceJoinUpdate;
+		// the transparencies of the layers before the wall was made transparent
+		private double[] origTransparency;
+		// the side the wall bears on, stepped by the bearing side button (0..3)
+		private int selectedBearingSide;
+		// the line of the section through the wall
+		private Line3 wallSectionLine;
 
 		public override void Insert2DRep(ViewMan2D viewMan)
 		{

@@ -117,9 +117,9 @@ namespace Torvolio.CaltaRa.Elements
 
         public override string GetTypeName(TypeNameCase nameCase) {
             switch (nameCase) {
-                case TypeNameCase.Singular: return Resources.ResourceHelper.GetString("strFacadeWallSingular");
-                case TypeNameCase.Plural: return Resources.ResourceHelper.GetString("strFacadeWallPlural");
-                case TypeNameCase.Genitive: return Resources.ResourceHelper.GetString("strFacadeWallGenitive");
+                case TypeNameCase.Singular: return CaltaRa.ResourceHelper.GetString("strFacadeWallSingular");
+                case TypeNameCase.Plural: return CaltaRa.ResourceHelper.GetString("strFacadeWallPlural");
+                case TypeNameCase.Genitive: return CaltaRa.ResourceHelper.GetString("strFacadeWallGenitive");
                 default: return base.GetTypeName(nameCase);
             }
         }
@@ -130,7 +130,7 @@ namespace Torvolio.CaltaRa.Elements
                 return null;
             }
 
-            args.PageDialog.Text = Resources.ResourceHelper.GetString("strFacadeWallSingular");
+            args.PageDialog.Text = CaltaRa.ResourceHelper.GetString("strFacadeWallSingular");
 
             IList stripDialog = this.AddDialogPages(args);
 
@@ -216,7 +216,7 @@ namespace Torvolio.CaltaRa.Elements
         public string PlaneName {
             get {
                 if (String.IsNullOrEmpty(Props.ObjectName))
-                    return Resources.ResourceHelper.GetString("strFacadeWallSingular");
+                    return CaltaRa.ResourceHelper.GetString("strFacadeWallSingular");
                 else
                     return Props.ObjectName;
             }

@@ -35,14 +35,14 @@ namespace Torvolio.CaltaRa.MultiMeasurement
                 // across it. That places it at 45 degrees between dir and its perpendicular, and
                 // the tick runs 0.075 to either side of p1.
                 Vector2 toVecIn = (p1.AddedToPoint(0.25, dir)).AddedToPoint(0.25, dir.Perpendiculared()).SubtractNormalized(p1);
-                var inPt1 = vmap2D.ViewManCtoWC(p1.AddedToPoint(0.075, toVecIn));
-                var inPt2 = vmap2D.ViewManCtoWC(p1.AddedToPoint(0.075, toVecIn.Inverted()));
+                var inPt1 = vmap2D.ViewManCtoWorldC(p1.AddedToPoint(0.075, toVecIn));
+                var inPt2 = vmap2D.ViewManCtoWorldC(p1.AddedToPoint(0.075, toVecIn.Inverted()));
                 var pt1 = vmap2D.WCtoDC(inPt1);
                 var pt2 = vmap2D.WCtoDC(inPt2);
                 graphics.DrawLine(pt1, pt2);
                 toVecIn = (p2.AddedToPoint(0.25, dir)).AddedToPoint(0.25, dir.Perpendiculared()).SubtractNormalized(p2);
-                inPt1 = vmap2D.ViewManCtoWC(p2.AddedToPoint(0.075, toVecIn));
-                inPt2 = vmap2D.ViewManCtoWC(p2.AddedToPoint(0.075, toVecIn.Inverted()));
+                inPt1 = vmap2D.ViewManCtoWorldC(p2.AddedToPoint(0.075, toVecIn));
+                inPt2 = vmap2D.ViewManCtoWorldC(p2.AddedToPoint(0.075, toVecIn.Inverted()));
                 pt1 = vmap2D.WCtoDC(inPt1);
                 pt2 = vmap2D.WCtoDC(inPt2);
                 graphics.DrawLine(pt1, pt2);
@@ -71,23 +71,23 @@ namespace Torvolio.CaltaRa.MultiMeasurement
             if (!line2.OnLineSegmentEx(new Vector2(Tool.CurrentPoint)))
                 line2 = line2.CreateParallel(-mDistance * 2.0);
 
-            Vector2 p1 = vmap2D.WCtoViewManC(new Vector3(line2.p1));
-            Vector2 p2 = vmap2D.WCtoViewManC(new Vector3(line2.p2));
+            Vector2 p1 = vmap2D.WorldCtoViewManC(new Vector3(line2.p1));
+            Vector2 p2 = vmap2D.WorldCtoViewManC(new Vector3(line2.p2));
             Vector2 vec1 = p2.SubtractNormalized(p1);
             // The line is extended 0.15 past each end, measured in ViewMan units along its own
             // direction.
-            Vector3 inPt1 = vmap2D.ViewManCtoWC(p1.AddedToPoint(0.15, vec1.Inverted()));
-            Vector3 inPt2 = vmap2D.ViewManCtoWC(p2.AddedToPoint(0.15, vec1));
+            Vector3 inPt1 = vmap2D.ViewManCtoWorldC(p1.AddedToPoint(0.15, vec1.Inverted()));
+            Vector3 inPt2 = vmap2D.ViewManCtoWorldC(p2.AddedToPoint(0.15, vec1));
             var pt1 = vmap2D.WCtoDC(inPt1);
             var pt2 = vmap2D.WCtoDC(inPt2);
             graphics.DrawLine(pt1, pt2);
-            inPt1 = vmap2D.ViewManCtoWC(p1.AddedToPoint(0.25, vec1.PerpendicularedRight()));
-            inPt2 = vmap2D.ViewManCtoWC(p1.AddedToPoint(0.25, vec1.Perpendiculared()));
+            inPt1 = vmap2D.ViewManCtoWorldC(p1.AddedToPoint(0.25, vec1.PerpendicularedRight()));
+            inPt2 = vmap2D.ViewManCtoWorldC(p1.AddedToPoint(0.25, vec1.Perpendiculared()));
             pt1 = vmap2D.WCtoDC(inPt1);
             pt2 = vmap2D.WCtoDC(inPt2);
             graphics.DrawLine(pt1, pt2);
-            inPt1 = vmap2D.ViewManCtoWC(p2.AddedToPoint(0.25, vec1.PerpendicularedRight()));
-            inPt2 = vmap2D.ViewManCtoWC(p2.AddedToPoint(0.25, vec1.Perpendiculared()));
+            inPt1 = vmap2D.ViewManCtoWorldC(p2.AddedToPoint(0.25, vec1.PerpendicularedRight()));
+            inPt2 = vmap2D.ViewManCtoWorldC(p2.AddedToPoint(0.25, vec1.Perpendiculared()));
             pt1 = vmap2D.WCtoDC(inPt1);
             pt2 = vmap2D.WCtoDC(inPt2);
             graphics.DrawLine(pt1, pt2);
@@ -115,9 +115,9 @@ namespace Torvolio.CaltaRa.MultiMeasurement
                 {
                     Vector3 inPt1 = new Vector3(fullMeasure.CurrentSegment.p1);
                     Vector3 inPt2 = new Vector3(fullMeasure.CurrentSegment.p2);
-                    var pt1 = vmap2D.WCtoViewManC(inPt1);
-                    var pt2 = vmap2D.WCtoViewManC(inPt2);
-                    var ptPos = vmap2D.WCtoViewManC(point);
+                    var pt1 = vmap2D.WorldCtoViewManC(inPt1);
+                    var pt2 = vmap2D.WorldCtoViewManC(inPt2);
+                    var ptPos = vmap2D.WorldCtoViewManC(point);
                     // pt3 is the cursor moved one unit along the segment, so the line ptPos-pt3 is
                     // parallel to the segment through the cursor.
                     Vector2 normVec = pt2.SubtractNormalized(pt1);

@@ -22,7 +22,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 		/// <summary>
 		/// The first click picks the wall, and the second click places the dimension chain at the
-		/// clicked distance. It always returns Failed, so the tool stays active for the next wall.
+		/// clicked distance. It always returns GoOn, so the tool stays active for the next wall.
 		/// </summary>
 		protected override Result TransferPoint(Vector3 point)
 		{
@@ -32,7 +32,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 				if (wall == null)
 				{
-					return Result.Failed;
+					return Result.GoOn;
 				}
 
 				Cursor = new CursorFullMeasure(this);
@@ -53,10 +53,10 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 					double distToLine = wallLine.PerpendicularPoint(new Vector2(CurrentPoint)).GetDistanceTo(new Vector2(CurrentPoint));
 					ViewMap2D vm = startViewMap as ViewMap2D;
-					Vector2 clickView = vm.WCtoViewManC(RefMeasurePoint);
+					Vector2 clickView = vm.WorldCtoViewManC(RefMeasurePoint);
 
-					Vector2 wallP1 = vm.WCtoViewManC(new Vector3(wallLine.p1));
-					Vector2 wallP2 = vm.WCtoViewManC(new Vector3(wallLine.p2));
+					Vector2 wallP1 = vm.WorldCtoViewManC(new Vector3(wallLine.p1));
+					Vector2 wallP2 = vm.WorldCtoViewManC(new Vector3(wallLine.p2));
 
 					// The side is worked out in view coordinates, so it matches what the user sees
 					// on screen.
@@ -71,7 +71,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				this.Cursor = new Torvolio.CyCore.Cursors.CursorChooseObject(this);
 			}
 
-			return Result.Failed;
+			return Result.GoOn;
 		}
 
 		/// <summary>

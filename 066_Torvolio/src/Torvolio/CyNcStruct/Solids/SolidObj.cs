@@ -43,6 +43,16 @@ namespace Torvolio.CyNcStruct.Solids
 		}
 
 		/// <summary>
+		/// The node a built body belongs to, for a solid whose Tag holds its SolidObj (as the
+		/// callers set it); null otherwise.
+		/// </summary>
+		public static NcNode GetNcNodeRef(CySolid.Solid solid)
+		{
+			SolidObj obj = (solid != null) ? solid.Tag as SolidObj : null;
+			return (obj != null) ? obj.mNcRef as NcNode : null;
+		}
+
+		/// <summary>
 		/// Turns the faces of the body around (after an odd number of mirrorings).
 		/// </summary>
 		public void SwapNormalDirection()

@@ -84,7 +84,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					// opposite end of the beam, and the same condition closes every solid's
 					// movement list.
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.Difference;
+					oBrick.BooleanOperation = eBooleanOperation.eDifference;
 					cnc_diff.Solids.Add(oBrick);
 
 					// The end bodies are added only when the processing length is above the
@@ -100,7 +100,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "&T*sin(45)", "-&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.Difference;
+						oZyl.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -108,7 +108,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "&T*sin(45)", "-&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.Difference;
+						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -129,7 +129,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						// chamfer.
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.Difference;
+						oKeil.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -139,7 +139,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("-45", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.Difference;
+						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 				}
@@ -155,7 +155,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-(0.5*&DSize)*sin(45)", "-(0.5*&DSize)*cos(45)"));
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "-0.5*&HZ+&T"));
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.Difference;
+					oBrick.BooleanOperation = eBooleanOperation.eDifference;
 					cnc_diff.Solids.Add(oBrick);
 
 					if (iFeed == 0 && dProcessingLength > 0.00001)
@@ -165,7 +165,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "-&T*sin(45)", "-&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.Difference;
+						oZyl.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -173,7 +173,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "-&T*sin(45)", "-&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.Difference;
+						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -186,7 +186,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil.Movements.Add(new NcMovementRotationGRAD("45", "0", "0"));
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.Difference;
+						oKeil.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -196,7 +196,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("45", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.Difference;
+						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 				}
@@ -209,7 +209,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-(0.5*&DSize)*sin(45)", "(0.5*&DSize)*cos(45)"));
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0.5*&HZ-&T"));
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.Difference;
+					oBrick.BooleanOperation = eBooleanOperation.eDifference;
 					cnc_diff.Solids.Add(oBrick);
 
 
@@ -220,7 +220,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "-&T*sin(45)", "&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0.5*&HZ-&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.Difference;
+						oZyl.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -228,7 +228,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "-&T*sin(45)", "&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0.5*&HZ-&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.Difference;
+						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -241,7 +241,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil.Movements.Add(new NcMovementRotationGRAD("135", "0", "0"));
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "-0.5*&WY", "0.5*&HZ-&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.Difference;
+						oKeil.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -251,7 +251,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("135", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "-0.5*&WY", "0.5*&HZ-&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.Difference;
+						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 
@@ -265,7 +265,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					oBrick.Movements.Add(new NcMovementTranslation("0", "(0.5*&DSize)*sin(45)", "(0.5*&DSize)*cos(45)"));
 					oBrick.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "0.5*&HZ-&T"));
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.Difference;
+					oBrick.BooleanOperation = eBooleanOperation.eDifference;
 					cnc_diff.Solids.Add(oBrick);
 
 					if (iFeed == 0 && dProcessingLength > 0.00001)
@@ -275,7 +275,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "&T*sin(45)", "&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "0.5*&HZ-&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.Difference;
+						oZyl.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -283,7 +283,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "&T*sin(45)", "&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "0.5*&HZ-&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.Difference;
+						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -296,7 +296,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil.Movements.Add(new NcMovementRotationGRAD("-135", "0", "0"));
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "0.5*&WY", "0.5*&HZ-&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.Difference;
+						oKeil.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -306,7 +306,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("-135", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "0.5*&WY", "0.5*&HZ-&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.Difference;
+						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 
@@ -331,7 +331,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 
 				// The child is itself a difference, so its solids are taken away from the part
 				// rather than added.
-				cnc_diff.BooleanOperation = eBooleanOperation.Difference;
+				cnc_diff.BooleanOperation = eBooleanOperation.eDifference;
 
 				oCNC.Clients.Add(cnc_diff);
 				return oCNC;

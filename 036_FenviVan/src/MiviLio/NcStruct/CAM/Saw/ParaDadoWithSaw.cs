@@ -2,7 +2,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Saw
 {
 	public class ParaDadoWithSaw : Torvolio.CyNcStruct.CAM.CncSaws.ParaBaseSaw
     {
-		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Front;
+		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
 		
 		// 0 = by width
 		public int iMeasurement = 0;
@@ -124,7 +124,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Saw
 				// Centres the cut across the width WY.
 				csNod1.Movements.Add(new Torvolio.CyNcStruct.NcMovementTranslation("0" ,"-0.5*&WY" ,"0"));
 				
-				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Minus;
+				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eDifference;
 				csNod0.Clients.Add(csNod1);
 
 				return csNod0;

@@ -3,7 +3,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.ScarfJointSimpleScarf
 	public class ParaBaseScarf : Torvolio.CyNcStruct.CAM.CncBasePara
 	{
 		// sets default reference to face
-		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Front;
+		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
 		
 		// left or right
 		public int RL = 0;

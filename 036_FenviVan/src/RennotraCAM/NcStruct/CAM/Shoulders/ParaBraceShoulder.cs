@@ -60,7 +60,7 @@ namespace FenviVan.RennotraCAM.NcStruct.CAM.Shoulders
                     moTen.Movements.Add(new NcMovementTranslation("(&HZ/tan(&Wi))", "0", "0"));
                     // Mirroring is the inverse of the shoulder's, because it tests RL==0.
                     moTen.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-                    moTen.BooleanOperation = eBooleanOperation.SUB;
+                    moTen.BooleanOperation = eBooleanOperation.eDifference;
                     cncDiff.Solids.Add(moTen);
                 }
 
@@ -88,7 +88,7 @@ namespace FenviVan.RennotraCAM.NcStruct.CAM.Shoulders
                 cncDiff.Parameter.Add(new NcPara("Fu",0.0,"&Fu"));
 
                 // The whole diff node is subtracted from the timber.
-                cncDiff.BooleanOperation = eBooleanOperation.SUB;
+                cncDiff.BooleanOperation = eBooleanOperation.eDifference;
 
                 cnc.Clients.Add(cncDiff);
         

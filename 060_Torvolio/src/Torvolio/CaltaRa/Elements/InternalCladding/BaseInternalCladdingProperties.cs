@@ -25,6 +25,7 @@ namespace Torvolio.CaltaRa.Elements.InternalCladding
     using Torvolio.CyVisu.Public;
     using Torvolio.Preview;
     using Infragistics.Win.Misc;
+    using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
     #region class BaseInternalCladdingProperties
 

@@ -12,6 +12,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
     using Torvolio.CyVisu.Collections;
     using Torvolio.CyVisu.Files;
     using Torvolio.CyVisu.Public;
+    using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
 
     #region class LayoutLoader
 

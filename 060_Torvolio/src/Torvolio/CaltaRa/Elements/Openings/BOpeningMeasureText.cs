@@ -185,7 +185,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
                 // the parent transform is reapplied afterwards.
                 Transform(Transformation.Matrix.Inverse(), false);
 
-                if(props.TextModifier != null)
+                if(props.MeasureTextModifier != null)
                 {
                     // The second text with superscript is shifted sideways by a quarter of its
                     // height. The side depends on the opening normal relative to the wall and on
@@ -251,7 +251,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             if (ChildTextIndex == 1)
             {
                 // Insert the measure line
-                var line = new V2DLine(measureLine, props.MeasureLineProps);
+                var line = new V2DLine(measureLine, props.MeasureLineProps, V2DObjectBehaviorFlags.Default);
                 line.Transform(Parent.Transformation.Matrix);
                 line.DrawAlwaysNormal = true;
                 viewMan.InsertV2DObject(this, line);
@@ -265,8 +265,9 @@ namespace Torvolio.CaltaRa.Elements.Openings
             var t = new V2DText(textPos2, TextProps.Text, TextProps.Font,
                 rectHeight, rectWidth, TextProps.TextData.Scaled,
                 TextProps.Angle, props.MeasureTextProps.Color,
-                TextProps.LineCount, TextProps.TextData.HAlign, TextProps.TextData.VAlign);
-            t.TextModifier = props.TextModifier;
+                TextProps.LineCount, TextProps.TextData.HAlign, TextProps.TextData.VAlign,
+                V2DObjectBehaviorFlags.Default, DrawingPriority);
+            t.TextModifier = props.MeasureTextModifier;
 
             viewMan.InsertV2DObject(this, t);
         }

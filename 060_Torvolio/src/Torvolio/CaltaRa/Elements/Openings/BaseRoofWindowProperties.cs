@@ -640,7 +640,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		
 		/// <summary>
 		/// Height of the lower edge: from the centre, half the height down the slope, then out
-		/// along the inverted normal by half of UpperAddStruct plus UpperAddWidth, measured above
+		/// along the inverted normal by half of ParentDepth plus SolidDeeperInside, measured above
 		/// workingPlaneLevel. Returns 0 when an argument is null.
 		/// </summary>
 		private double CalculateParapetHeight(BaseOpening bo, Vector3 refPoint, double workingPlaneLevel, Vector3 invertedNormalPitched, Vector3 invertedNormal)
@@ -649,14 +649,14 @@ namespace Torvolio.CaltaRa.Elements.Openings
 				return 0d;
 			
 			refPoint = refPoint + invertedNormalPitched * (0.5 * this.height);
-			refPoint = refPoint + invertedNormal * (0.5 * bo.UpperAddStruct + bo.UpperAddWidth);
+			refPoint = refPoint + invertedNormal * (0.5 * bo.ParentDepth + bo.SolidDeeperInside);
 			
 			return refPoint.z - workingPlaneLevel;
 		}
 		
 		/// <summary>
-		/// Height of the upper edge: half the height up the slope, then by half of UpperAddStruct
-		/// plus DnDistance along the normal, measured above workingPlaneLevel.
+		/// Height of the upper edge: half the height up the slope, then by half of ParentDepth
+		/// plus SolidDeeperOutside along the normal, measured above workingPlaneLevel.
 		/// </summary>
 		private double CalculateClearanceHeight(BaseOpening bo, Vector3 refPoint, double workingPlaneLevel, Vector3 refNormalPitched, Vector3 refNormal)
 		{
@@ -664,7 +664,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 				return 0d;
 			
 			refPoint = refPoint + refNormalPitched * (0.5 * this.height);
-			refPoint = refPoint + refNormal * (0.5 * bo.UpperAddStruct + bo.DnDistance);
+			refPoint = refPoint + refNormal * (0.5 * bo.ParentDepth + bo.SolidDeeperOutside);
 			
 			return refPoint.z - workingPlaneLevel;
 		}

@@ -61,7 +61,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
             }
             else
             {
-                MeasureTextProps.ReadDefaults(new CyDialogDefaultsEventArgs(MeasureTextProps));
+                MeasureTextProps.ReadDefaults(new CyDialogDefaultsEventArgs(MeasureTextProps, false));
             }
 
             // Only the ID of the presentation description is kept. The unit is cloned so the
@@ -226,7 +226,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
                 }
                 else
                 {
-                    MeasureTextProps.ReadDefaults(new CyDialogDefaultsEventArgs(MeasureTextProps));
+                    MeasureTextProps.ReadDefaults(new CyDialogDefaultsEventArgs(MeasureTextProps, false));
                 }
             }
 

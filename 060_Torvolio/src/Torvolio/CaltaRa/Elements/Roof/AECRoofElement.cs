@@ -225,7 +225,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         {
                             HatchFillProperties fillProps;
                             GetSolidFillProperties(solid, out fillProps);
-                            viewManSection.InsertSolid(this, solid, lineProperties, fillProps, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snappable | V2DObjectBehaviorFlags.DefaultDispOrder);
+                            viewManSection.InsertSolid(this, solid, lineProperties, fillProps, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snappable | V2DObjectBehaviorFlags.Visible);
                         }
                     }
                 }
@@ -242,7 +242,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     }
                     foreach (Poly3Ex poly in solidFacePolys)
                     {
-                        viewMan.InsertPoly3Ex(this, poly, lineProperties, fillProperties, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snappable | V2DObjectBehaviorFlags.DefaultDispOrder);
+                        viewMan.InsertPoly3Ex(this, poly, lineProperties, fillProperties, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snappable | V2DObjectBehaviorFlags.Visible);
                     }
                 }
             }

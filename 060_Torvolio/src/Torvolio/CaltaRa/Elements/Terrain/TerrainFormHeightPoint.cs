@@ -104,7 +104,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
           // The text box is measured for a single "X" and multiplied by the view scale. For
           // example, a height of 0.004 at scale 100 gives 0.4 world units. If measuring fails, the
           // 0.25 defaults stay.
-          if (V2DText.GetTextBoxDIN(g, tp.Font, "X", ref width, ref height, this.OldTextMeasure))
+          if (V2DText.GetTextBoxDIN(g, tp.Font, "X", ref width, ref height))
           {
             viewScale = viewMan.Scale;
             textHeight = (props.TextProps.TextData.Scaled ? 0.25 : (height) * viewScale);

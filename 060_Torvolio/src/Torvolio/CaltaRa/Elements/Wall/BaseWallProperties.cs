@@ -60,7 +60,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		public BaseWallProperties(Type baseObjectType, int subType, bool createDefaultMaterials) : base(baseObjectType, subType)
 		{
 			DataVersion = 4;
-			preferedPageDialog = PageDialogType.Preview2D3D;
+			preferedPageDialog = PageDialogType.TreeDialog;
 
 			if(baseObjectType == typeof(BaseDormer) || baseObjectType.IsSubclassOf(typeof(BaseDormer)))
 				fWallType = WallType.Outer; //wall type is unspecific therefor set to defaul
@@ -123,15 +123,15 @@ namespace Torvolio.CaltaRa.Elements.Wall
 			///////////////////////////////////////////////////////////////
 
 			fWallFaceLineProps = new BaseList<LineProperties>();
-			LineProperties lp = new LineProperties(LineStyle.Dotted, 0.25F, Color.Black);
+			LineProperties lp = new LineProperties(LineStyle.Solid, 0.25F, Color.Black);
 			lp.PenStyle = PenStyle.Solid;
 			lp.FillProperties = new FillProperties();
 
 			if(fWallType == WallType.UnderBeam)
-				lp.PenStyle = PenStyle.Dashed;
+				lp.PenStyle = PenStyle.Dash;
 			else if(fWallType == WallType.DivideRoom)
 			{
-				lp.PenStyle = PenStyle.Double;
+				lp.PenStyle = PenStyle.DashDotDot;
 			}
 
 			// Beam and foundation types get four face line styles, each its own copy. All other
@@ -399,7 +399,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 					// Scaled along the wall direction, then turned perpendicular, so the move goes
 					// across the wall and not along it.
 					Vector2 centerMove = new Vector2(wall.Direction);
-					centerMove.Multiply(distance);
+					centerMove.Scale(distance);
 					centerMove.Perpendicular();
 
 					//invert direction if wall is not completly oupter wall and has inner wall sides.
@@ -500,9 +500,9 @@ namespace Torvolio.CaltaRa.Elements.Wall
     {
       AddDialogPagesEventArgs arg = new AddDialogPagesEventArgs(args);
 
-      args.PageDialog.DataEventHandling = PageEventHandlingType.SubscribeAll;
-      args.PageDialog.DefaultsEventHandling = PageEventHandlingType.SubscribeExcept3D;
-      args.PageDialog.PreviewEventHandling = PageEventHandlingType.InitializeObject;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
+      args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+      args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
       FireAddingDialogPages(arg);
 

@@ -68,7 +68,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 BaseWall theWall, Vector3 wallStartPoint) :
             base(doc, foil, undoText, ChooseType.Wall)
         {
-            this.exclusivityMode = ExclusiveMode.With;
+            this.exclusivityMode = ExclusiveMode.Exclusive;
             this.showOptionsControl = showOptionsControl;
 
             // The choose-object constraint is swapped for one that only admits points while no
@@ -104,7 +104,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             // we have to screw back the extended part, because we use
             // reshaping for "resizing"
-            if (!aborted && result == Tool.Result.Finished)
+            if (!aborted && result == Tool.Result.Done)
             {
                 // The wall was only stretched for preview, so its final geometry is written here
                 // as one reshape.
@@ -134,7 +134,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             base.OnDeactivate(result);
 
             // update view
-            this.UpdateAllViews(ViewUpdateReason.GeometryModified);
+            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
 
             // switch off show top view edges for all concerned walls
             this.ShowTopViewEdgesBla(false);
@@ -193,10 +193,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
             if (this.wallDirection == null || !this.wallDirection.NearEqual(direction))
             {
                 this.wallDirection = direction;
-                this.UpdateAllViews(ViewUpdateReason.OrientationModified);
+                this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             }
 
-            return Tool.Result.Standard;
+            return Tool.Result.GoOn;
         }
 
         /// <summary>
@@ -259,7 +259,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     {
                         this.wall = null;
 
-                        return Tool.Result.Standard;
+                        return Tool.Result.GoOn;
                     }
 
                     this.startAtP1 = true;
@@ -273,7 +273,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     if (this.wall.HasFixedIntersection(false))
                     {
                         this.wall = null;
-                        return Tool.Result.Standard;
+                        return Tool.Result.GoOn;
                     }
 
                     // Here P1 stays fixed and the wall grows past P2.
@@ -307,22 +307,22 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // onto other objects.
                 this.adjustAtObjectFlags = SnapOnObjectFlags.TransferParentControlPts | SnapOnObjectFlags.TransferFull;
 
-                return Tool.Result.Standard;
+                return Tool.Result.GoOn;
             }
             else if (this.document.DocUndoManager.CurrentEntry != null)
             {
-                return Tool.Result.Finished;
+                return Tool.Result.Done;
             }
 
             // A zero-length pick, where the start and end points coincide, is ignored.
             if (wallCursor != null  && wallCursor.CurrentWallPoint1.NearEqual(wallCursor.CurrentWallPoint2))
             {
-                return Tool.Result.Standard;
+                return Tool.Result.GoOn;
             }
 
             this.wallPoint2 = wallCursor?.CurrentWallPoint2;
             this.DetachFromWall();
-            return Tool.Result.Standard;
+            return Tool.Result.GoOn;
         }
 
         /// <summary>
@@ -436,7 +436,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 }
             }
 
-            this.UpdateAllViews(ViewUpdateReason.OrientationModified);
+            this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
         }
 
         /// <summary>
@@ -575,7 +575,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// </summary>
         private void UpdateViewsAndCursor()
         {
-            this.UpdateAllViews(ViewUpdateReason.GeometryModified);
+            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
 
             if (this.wall != null)
             {

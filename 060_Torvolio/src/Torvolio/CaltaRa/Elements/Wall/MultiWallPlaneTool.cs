@@ -35,7 +35,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// <param name="foil">Foil</param>
         /// <param name="undoText">Undo text</param>
         public MultiWallPlaneTool(Document doc, BFoil foil,string undoText)
-            : base(doc, foil, undoText,null, ExclusiveMode.Without)
+            : base(doc, foil, undoText,null, ExclusiveMode.Nestable)
         {
             wallSideData = new List<WallSideData>();
             this.cursor = new MultiWallPlaneCursor(this);
@@ -53,10 +53,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
             this.CreatePolyList();
             if(this.ResultingObject == null)
             {
-                return Result.Standard;
+                return Result.GoOn;
             }
 
-            return Result.FinishedWithResult;
+            return Result.Object;
         }
 
         public override Tool.Result OnMouseMove(object sender, System.Windows.Forms.MouseEventArgs e, IViewMapGeo viewMap)
@@ -167,16 +167,16 @@ namespace Torvolio.CaltaRa.Elements.Wall
             Tool.Result result = base.OnKeyDown(sender, e, viewMap);
 
             // finish
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
                 this.CreatePolyList();
 
                 if (this.ResultingObject == null)
                 {
-                    return Result.Standard;
+                    return Result.GoOn;
                 }
 
-                return Result.FinishedWithResult;
+                return Result.Object;
             }
 
             return result;

@@ -89,7 +89,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             ToolStack toolStack = this.ParentTool.Document.ToolStack;
             // A Standard result means the tool keeps running, so it stays on the stack.
-            if (toolStack != null && result != Tool.Result.Standard)
+            if (toolStack != null && result != Tool.Result.GoOn)
             {
                 toolStack.Pop(result);
             }
@@ -116,10 +116,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
             // edtLength
             // 
             this.edtLength.BackColor = System.Drawing.Color.Transparent;
-            this.edtLength.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Label;
+            this.edtLength.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Always;
             resources.ApplyResources(this.edtLength, "edtLength");
             this.edtLength.Name = "edtLength";
-            this.edtLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.edtLength.ValueChanging += new System.EventHandler(this.edtLength_ValueChanging);
             this.edtLength.ValueChanged += new System.EventHandler(this.edtLength_ValueChanged);
             // 

@@ -652,11 +652,11 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             bool flag = doc.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
             // The insert and its child inserts are recorded in one undo entry, so a single undo
             // removes the whole facade grid.
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.PropertyChange,
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed,
                 ResourceHelper.GetString("strInsertFacade"));
 
             doc.Insert(facadeElem, facadeWall.Foil);
-            facadeElem.InsertChildrenToDocument(Document.UndoMode.AddToUndo, true);
+            facadeElem.InsertChildrenToDocument(Document.UndoMode.CreateItem, true);
 
             facadeElem.IsSelected = false;
 

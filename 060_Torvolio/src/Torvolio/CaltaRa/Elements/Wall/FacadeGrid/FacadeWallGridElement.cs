@@ -260,7 +260,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                         for (int j = 0; j < _row.GridFields.Count; j++)
                         {
                             var _row1 = (FacadeWallField)(BaseGridField)_row.GridFields[(int)j];
-                            if (_row1.State == FieldState.Normal)
+                            if (_row1.State == FieldState.StateDefined)
                             {
                                 var fieldPoly = new Poly3Ex(_row1.MainSurface);
                                 // The field is moved to mid-thickness and then centred at the
@@ -416,7 +416,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
 
         public override bool IsMutableBy(Modifications modification)
         {
-            return (modification == Modifications.PropertyValues);
+            return (modification == Modifications.AssignProperties);
         }
 
         protected override void OnAppliedData(AppliedDataEventArgs eventArgs)
@@ -519,7 +519,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             fieldNode.AddPolygons(polyList3);
 
             ((ISceneNode)fieldNode).Selectable = (true);
-            ((ISceneNode)fieldNode).RecalcTexcoords(TextureMode.Y);
+            ((ISceneNode)fieldNode).RecalcTexcoords(TextureMode.PerPlanarFace);
             ((ISceneNode)fieldNode).ApplyTransformToGeometry();
             return fieldNode;
         }
