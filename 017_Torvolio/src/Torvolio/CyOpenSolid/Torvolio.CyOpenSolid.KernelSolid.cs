@@ -539,7 +539,8 @@ namespace Torvolio.CyOpenSolid
 
         /// <summary>
         /// Maps every point by p' = L p + t (L given row by row) and every normal by the inverse
-        /// transposed L. A mirroring L turns the faces around so that they still face outward.
+        /// transposed L times its determinant. A mirroring L keeps the loops' order, so the image of a solid
+        /// faces inward: the callers turn mirrored solids back themselves (NcBaseSolid.FixSolutionNormal).
         /// </summary>
         public void Transform(double[,] l, double tx, double ty, double tz)
         {
@@ -559,7 +560,7 @@ namespace Torvolio.CyOpenSolid
             c[2, 0] = l[0, 1] * l[1, 2] - l[0, 2] * l[1, 1];
             c[2, 1] = l[0, 2] * l[1, 0] - l[0, 0] * l[1, 2];
             c[2, 2] = l[0, 0] * l[1, 1] - l[0, 1] * l[1, 0];
-            double sign = det < 0.0 ? -1.0 : 1.0;
+            double sign = 1.0;
             foreach (KernelPolygon polygon in this.Polygons)
             {
                 foreach (KernelVertex vertex in polygon.Vertices)
@@ -573,14 +574,6 @@ namespace Torvolio.CyOpenSolid
                 TransformNormal(c, sign, ref polygon.Plane.nx, ref polygon.Plane.ny, ref polygon.Plane.nz);
                 KernelVertex first = polygon.Vertices[0];
                 polygon.Plane.w = polygon.Plane.nx * first.x + polygon.Plane.ny * first.y + polygon.Plane.nz * first.z;
-            }
-            if (det < 0.0)
-            {
-                // The image of a mirrored solid is wound the other way round: turn the loops back.
-                foreach (KernelPolygon polygon in this.Polygons)
-                {
-                    polygon.Vertices.Reverse();
-                }
             }
         }
 

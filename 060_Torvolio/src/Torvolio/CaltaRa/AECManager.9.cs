@@ -864,7 +864,7 @@ namespace Torvolio.CaltaRa
             if (viewMap.ViewMan is ViewManTopView)
             {
                 PrintingSequenceDialog dialog = new PrintingSequenceDialog();
-                dialog.Init(viewMap as ViewMap2D);
+                dialog.SetPrintingMap(viewMap as ViewMap2D);
                 dialog.ShowDialog();
             }
         }
