@@ -1,14 +1,14 @@
-using Brivelin.PrilaZo.IO;
-using Brivelin.CyVisu.Files;
-using Brivelin.CyVisu.Public;
+using Torvolio.PrilaZo.IO;
+using Torvolio.CyVisu.Files;
+using Torvolio.CyVisu.Public;
 using msclr.interop;
 using mootools;
 using System;
 using System.Runtime.ExceptionServices;
 using System.Runtime.InteropServices;
-namespace Brivelin.BrasaVelLibrary
+namespace Torvolio.BrasaVelLibrary
 {
-	public class Loader : AsyncIoBase, ISceneNodeLoader, IDisposable
+	public partial class Loader : AsyncIoBase, ISceneNodeLoader, IDisposable
 	{
 		private FileTypeDescriptionList supportedFileTypes;
 
@@ -74,7 +74,7 @@ namespace Brivelin.BrasaVelLibrary
 			}
 		}
 
-		public sealed override void Dispose()
+		public void Dispose()
 		{
 			Dispose(true);
 			GC.SuppressFinalize(this);

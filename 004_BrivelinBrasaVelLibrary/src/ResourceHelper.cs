@@ -1,4 +1,4 @@
-namespace Brivelin.BrasaVelLibrary
+namespace Torvolio.BrasaVelLibrary
 {
     public sealed class ResourceHelper
     {

@@ -261,6 +261,44 @@ namespace Torvolio.CyMath
       return normal.DotProduct(point) - d;
     }
 
+    /// <summary>
+    /// True when the box from min to max lies wholly in the plane's half space (the side
+    /// against the normal, Util.PlaneSide.Inside; corners on the plane count).
+    /// </summary>
+    public bool EnclosesBounds(Vector3 min, Vector3 max)
+    {
+      foreach (Vector3 corner in BoxCorners(min, max))
+        if (GetSide(corner) == Util.PlaneSide.Outside)
+          return false;
+      return true;
+    }
+
+    /// <summary>
+    /// True when the plane cuts the box from min to max: corners lie on both sides.
+    /// </summary>
+    public bool IntersectsBounds(Vector3 min, Vector3 max)
+    {
+      bool inside = false, outside = false;
+      foreach (Vector3 corner in BoxCorners(min, max))
+      {
+        Util.PlaneSide side = GetSide(corner);
+        inside |= side == Util.PlaneSide.Inside;
+        outside |= side == Util.PlaneSide.Outside;
+      }
+      return inside && outside;
+    }
+
+    static Vector3[] BoxCorners(Vector3 min, Vector3 max)
+    {
+      return new Vector3[]
+      {
+        new Vector3(min.x, min.y, min.z), new Vector3(max.x, min.y, min.z),
+        new Vector3(min.x, max.y, min.z), new Vector3(max.x, max.y, min.z),
+        new Vector3(min.x, min.y, max.z), new Vector3(max.x, min.y, max.z),
+        new Vector3(min.x, max.y, max.z), new Vector3(max.x, max.y, max.z),
+      };
+    }
+
     public Util.PlaneSide GetSide(Vector3 point)
     {
       double dist = GetDistance(point);

@@ -380,6 +380,20 @@ namespace Torvolio.CyMath
       Append(Matrix4.Mirror(new Plane(normal, center)));
     }
 
+    /// <summary>
+    /// True when all matrix values are near equal to the other transformation's.
+    /// </summary>
+    public bool NearEqual(Transform3D transform)
+    {
+      if (transform == null)
+        return false;
+      Matrix4 a = this.Matrix, b = transform.Matrix;
+      for (int i = 0; i < 16; i++)
+        if (!Util.NearEqual(a[i], b[i]))
+          return false;
+      return true;
+    }
+
     public override string ToString()
     {
       return "Transform3D " + matrix;

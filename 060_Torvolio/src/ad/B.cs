@@ -264,7 +264,7 @@ namespace ad
                     // The reference plane is the page's XZ plane shifted by offsetFactor times the
                     // page width. -0.5 and 0.5 select the two side faces of the member.
                     PlanePN planePN = new PlanePN(page.GetPlaneXZ(offsetFactor * page.sizeY));
-                    NcPage hipPage = new NcPage(ncNode, eRefPageTyp.RefPageT2, refPage: true);
+                    NcPage hipPage = new NcPage(ncNode, eRefPageTyp.eBottom, middel: true);
                     RayXYZ lowerRay = new RayXYZ(hipPage.GetRay(-0.5 * hipPage.sizeY, 0.0));
                     RayXYZ upperRay = new RayXYZ(hipPage.GetRay(0.5 * hipPage.sizeY, 0.0));
                     Vector3 lowerPoint = lowerRay.InterSection(planePN);
@@ -544,12 +544,12 @@ namespace ad
                                 plane = new PlanePN(sideRay.Org + sideRay.Dir * 0.5, Vector3.Normalize(new Vector3(0.0 - sideRay.Dir.y, sideRay.Dir.x, 0.0)));
                                 // This branch uses an offset of 0.2, unlike the 0.0 of the other
                                 // lower cuts.
-                                CncSaws.CNC_PlaceSaw(node, low, plane, null, 0.2, allSaws: true);
+                                CncSaws.CNC_PlaceSaw(node, low, plane, null, 0.2, addCut: true);
                             }
                             else
                             {
                                 this.ComputeEndCutPlanes(false, node, low, high, ref sideEdge, ref neighbourSideEdge, ref sideRay, ref neighbourSideRay, ref plane, ref neighbourPlane);
-                                CncSaws.CNC_PlaceSaw(node, low, plane, neighbourPlane, 0.0, allSaws: true);
+                                CncSaws.CNC_PlaceSaw(node, low, plane, neighbourPlane, 0.0, addCut: true);
                             }
                         }
                         else
@@ -563,7 +563,7 @@ namespace ad
                                     plane = neighbourPlane;
                                     neighbourPlane = null;
                                 }
-                                CncSaws.CNC_PlaceSaw(node, low, plane, neighbourPlane, 0.0, allSaws: true);
+                                CncSaws.CNC_PlaceSaw(node, low, plane, neighbourPlane, 0.0, addCut: true);
                             }
                             if (secondPlane != null || neighbourSecondPlane != null)
                             {
@@ -572,7 +572,7 @@ namespace ad
                                     secondPlane = neighbourSecondPlane;
                                     neighbourSecondPlane = null;
                                 }
-                                CncSaws.CNC_PlaceSaw(node, low, secondPlane, neighbourSecondPlane, 0.0, allSaws: true);
+                                CncSaws.CNC_PlaceSaw(node, low, secondPlane, neighbourSecondPlane, 0.0, addCut: true);
                             }
                         }
                     }
@@ -600,7 +600,7 @@ namespace ad
                     if (upperSideEdge != null && neighbourUpperSideEdge != null)
                     {
                         this.ComputeEndCutPlanes(true, node, low, high, ref upperSideEdge, ref neighbourUpperSideEdge, ref upperSideRay, ref neighbourUpperSideRay, ref upperPlane, ref neighbourUpperPlane);
-                        CncSaws.CNC_PlaceSaw(node, high, upperPlane, neighbourUpperPlane, 0.0, allSaws: true);
+                        CncSaws.CNC_PlaceSaw(node, high, upperPlane, neighbourUpperPlane, 0.0, addCut: true);
                     }
                     else if (upperSideEdge != null || neighbourUpperSideEdge != null)
                     {
@@ -624,7 +624,7 @@ namespace ad
                         }
                         // If neither side produced a plane, both stay null and the saw call
                         // receives no planes.
-                        CncSaws.CNC_PlaceSaw(node, high, upperPlane, neighbourUpperPlane, 0.0, allSaws: true);
+                        CncSaws.CNC_PlaceSaw(node, high, upperPlane, neighbourUpperPlane, 0.0, addCut: true);
                     }
                 }
                 return true;
@@ -667,7 +667,7 @@ namespace ad
                 start = end;
                 end = swapPoint;
             }
-            NcPage ncPage = new NcPage(node, eRefPageTyp.RefPageT2, refPage: true);
+            NcPage ncPage = new NcPage(node, eRefPageTyp.eBottom, middel: true);
             if (!this.GetHipRafterSidePlane(start, end, edge1, -0.5, ncPage, ref plane1))
             {
                 // The fallback is a vertical plane through the middle of the edge, with its normal
@@ -710,19 +710,19 @@ namespace ad
                     if (baseAxis.Dir.z < 0.0)
                     {
                         baseAxis = RayXYZ.Turn180(baseAxis);
-                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eYHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eTopRight, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                         startPlane = new PlanePN(baseAxis.Org, normal, null);
                         finalPlane = null;
                         // The reference point is the origin of the T4 page, one face of the beam.
                         // It marks the side that the cut keeps.
-                        referencePoint = new NcPage(ncNode, eRefPageTyp.RefPageT4, refPage: true).GetRay(0.0, 0.0).Org;
+                        referencePoint = new NcPage(ncNode, eRefPageTyp.eTop, middel: true).GetRay(0.0, 0.0).Org;
                     }
                     else
                     {
-                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eXHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eTopLeft, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                         startPlane = new PlanePN(baseAxis.Org, normal, null);
                         finalPlane = null;
-                        referencePoint = new NcPage(ncNode, eRefPageTyp.RefPageT4, refPage: true).GetRay(0.0, 0.0).Org;
+                        referencePoint = new NcPage(ncNode, eRefPageTyp.eTop, middel: true).GetRay(0.0, 0.0).Org;
                     }
                 }
                 else
@@ -732,7 +732,7 @@ namespace ad
                         return null;
                     }
                     referencePoint = (baseAxis.Org.Clone() as Vector3);
-                    ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eZHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                    ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eTopMiddle, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                 }
                 if (ncNode == null)
                 {
@@ -814,7 +814,7 @@ namespace ad
                     // inverse.
                     baseAxis.Org = baseAxis.Org + result.MultNormalNotNormalize(new Vector3(0.0, 0.0, lift));
                 }
-                ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strValleyRafter"), baseAxis, eAxisPosture.eZHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strValleyRafter"), baseAxis, eAxisPosture.eTopMiddle, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                 if (ncNode == null)
                 {
                     return null;
@@ -990,14 +990,14 @@ namespace ad
                     return null;
                 }
                 Vector2 boardSize = this.roofElement.RoofProps.SizeValleyBoard.Clone() as Vector2;
-                eAxisPosture axisPosture = eAxisPosture.eXHorizEdgeInv;
+                eAxisPosture axisPosture = eAxisPosture.eBottomLeft;
                 // The axis is made to run upward. A reversed edge also switches the posture, so
                 // the board lies on the same face either way.
                 RayXYZ axis = new RayXYZ(withDir: true, edge.Clone() as Vector3, edge.P2, edge);
                 if (axis.Org.z > axis.End.z)
                 {
                     axis = RayXYZ.Turn180(axis);
-                    axisPosture = eAxisPosture.eYHorizEdgeInv;
+                    axisPosture = eAxisPosture.eBottomRight;
                 }
                 Matrix34 neighbourMatrix = (neighbourSurface.Crease.CreaseDataReference as RoofCrease).GetMatrix();
                 Matrix34 neighbourInverse = Matrix34.Invert(neighbourMatrix);
@@ -1575,7 +1575,7 @@ namespace ad
                     // Axes that end up 0.1 or shorter after trimming produce no beam.
                     if (templatePurlin != null && axis.Dir.Length > 0.1)
                     {
-                        NcNode beam = ncNode.CreateBeamNode(addToTree: true, templatePurlin.Name, axis, eAxisPosture.eXHorizEdge, templatePurlin.Size.x, templatePurlin.Size.y, templatePurlin.MatID);
+                        NcNode beam = ncNode.CreateBeamNode(addToTree: true, templatePurlin.Name, axis, eAxisPosture.eTopLeft, templatePurlin.Size.x, templatePurlin.Size.y, templatePurlin.MatID);
                         if (beam != null)
                         {
                             // The created beam is stored on the axis origin, so that ClippPurlins,
@@ -1622,7 +1622,7 @@ namespace ad
                     }
                     referencePoint = new Vector3(axis.Org + axis.Dir + Vector3.Normalize(axis.Dir) * 10.0);
                 }
-                CncSaws.CNC_PlaceSaw(item, referencePoint, plane, secondPlane, offset, allSaws: true);
+                CncSaws.CNC_PlaceSaw(item, referencePoint, plane, secondPlane, offset, addCut: true);
             }
         }
 
@@ -1728,7 +1728,7 @@ namespace ad
                                 }
                                 // Only this eaves head cut passes allSaws false. Every other cut
                                 // in this class passes true.
-                                CncSaws.CNC_PlaceSaw(item, referencePoint, plane, secondPlane, 0.0, allSaws: false);
+                                CncSaws.CNC_PlaceSaw(item, referencePoint, plane, secondPlane, 0.0, addCut: false);
                             }
                             break;
                         }
@@ -1798,7 +1798,7 @@ namespace ad
                             if (ncNode != null)
                             {
                                 Vector3 direction = new Vector3(edge.P2 - edge);
-                                NcPage ncPage = new NcPage(ncNode, eRefPageTyp.RefPageT2, refPage: true);
+                                NcPage ncPage = new NcPage(ncNode, eRefPageTyp.eBottom, middel: true);
                                 PlanePN plane = null;
                                 // The side face of the neighbour member is chosen by the edge
                                 // direction: the -0.5 face for falling edges, otherwise the +0.5
@@ -1847,7 +1847,7 @@ namespace ad
             // Axes of 0.1 or less give no beam. Nodes are not added to the tree here.
             if (axis.Dir.Length > 0.1)
             {
-                NcNode ncNode = parent.CreateBeamNode(addToTree: false, name, axis, eAxisPosture.eZHorizEdge, size.x, size.y, roofElement.MatRafter);
+                NcNode ncNode = parent.CreateBeamNode(addToTree: false, name, axis, eAxisPosture.eTopMiddle, size.x, size.y, roofElement.MatRafter);
                 if (ncNode != null)
                 {
                     ncNode.Typ = type;
@@ -2306,7 +2306,7 @@ namespace ad
                         // checked against the edges below.
                         if (axis.Dir.Length > 0.3)
                         {
-                            NcNode ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strRafter"), result, eAxisPosture.eZHorizEdge, woodWidth, woodHeight, this.roofElement.MatRafter);
+                            NcNode ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strRafter"), result, eAxisPosture.eTopMiddle, woodWidth, woodHeight, this.roofElement.MatRafter);
                             if (ncNode != null)
                             {
                                 ncNode.Typ = 10006;
@@ -2508,7 +2508,7 @@ namespace ad
                     for (int i = 0; i < collarAxes.Count; i++)
                     {
                         RayXYZ axis = collarAxes.Item(i);
-                        NcNode collarNode = ncNode.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strCollar"), axis, eAxisPosture.eZHorizEdge, templateCollarBeam.Width, templateCollarBeam.Height, roofElement.MatRafter);
+                        NcNode collarNode = ncNode.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strCollar"), axis, eAxisPosture.eTopMiddle, templateCollarBeam.Width, templateCollarBeam.Height, roofElement.MatRafter);
                         if (collarNode != null)
                         {
                             collarNode.Typ = 10010;
@@ -2519,9 +2519,9 @@ namespace ad
                                 // The reference points lie half an axis length beyond each end, so
                                 // each plane cuts off the outside of its own end.
                                 Vector3 referenceAxisOrg = axis.Org - axis.Dir * 0.5;
-                                CncSaws.CNC_PlaceSaw(collarNode, referenceAxisOrg, planes.mPlane1, null, 0.0, allSaws: true);
+                                CncSaws.CNC_PlaceSaw(collarNode, referenceAxisOrg, planes.mPlane1, null, 0.0, addCut: true);
                                 Vector3 referenceAxisOrg2 = axis.Org + axis.Dir * 1.5;
-                                CncSaws.CNC_PlaceSaw(collarNode, referenceAxisOrg2, planes.mPlane2, null, 0.0, allSaws: true);
+                                CncSaws.CNC_PlaceSaw(collarNode, referenceAxisOrg2, planes.mPlane2, null, 0.0, addCut: true);
                             }
                         }
                     }

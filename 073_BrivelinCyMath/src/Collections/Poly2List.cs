@@ -100,6 +100,25 @@ namespace Torvolio.CyMath.Collections
       this.RemoveAll(p => p == null || !p.IsValid);
     }
 
+    /// <summary>
+    /// Removes null polygons and polygons without points; with zeroArea also those whose area
+    /// is near zero.
+    /// </summary>
+    public void RemoveEmptyPolygons(bool zeroArea)
+    {
+      this.RemoveAll(p => p == null || p.PointCount == 0 || (zeroArea && Util.NearZero(p.Area)));
+    }
+
+    /// <summary>
+    /// Removes duplicate and collinear points of every polygon (see Poly2.RemoveUnnecessaryPoints).
+    /// </summary>
+    public void RemoveUnnecessaryPoints()
+    {
+      foreach (Poly2 p in this)
+        if (p != null)
+          p.RemoveUnnecessaryPoints();
+    }
+
     public void Transform(Matrix4 matrix)
     {
       foreach (Poly2 p in this)

@@ -137,6 +137,73 @@ namespace Torvolio.CyMath.Collections
     }
 
     /// <summary>
+    /// Adds the hole to the polygon whose outline holds it (the smallest of several); a hole
+    /// that no outline holds is dropped. Outlines must be added before their holes.
+    /// </summary>
+    public void AddHole(Poly3 hole)
+    {
+      if (hole == null || hole.PointCount == 0)
+        return;
+      Poly3Ex owner = null;
+      foreach (Poly3Ex p in this)
+        if (p.Contours[0].IsPointInside(hole.Points[0], true, true)
+            && (owner == null || p.Contours[0].Area < owner.Contours[0].Area))
+          owner = p;
+      if (owner != null)
+        owner.AddHole(hole);
+    }
+
+    /// <summary>
+    /// The polygons whose plane normal is near equal to the given one (same items, no copies).
+    /// </summary>
+    public Poly3ExList GetPolys(Vector3 normal)
+    {
+      Poly3ExList result = new Poly3ExList();
+      foreach (Poly3Ex p in this)
+        if (p.GetPolygonPlane().Normal.NearEqual(normal))
+          result.Add(p);
+      return result;
+    }
+
+    /// <summary>
+    /// True when a polygon of this list and one of the other list lying in the same plane
+    /// overlap: their outline edges cross or one holds a point of the other. With touching,
+    /// outlines that only share edge pieces or corners count too. Polygons in different planes
+    /// never count.
+    /// </summary>
+    public bool IsInstersecting(Poly3ExList other, bool touching)
+    {
+      if (other == null)
+        return false;
+      foreach (Poly3Ex a in this)
+      {
+        Plane plane = a.GetPolygonPlane();
+        BBox3 boxA = a.GetBBox();
+        boxA.Inflate(Util.Epsilon);
+        foreach (Poly3Ex b in other)
+        {
+          if (b == null || b.ContourCount == 0 || b.Contours[0].PointCount == 0)
+            continue;
+          if (!plane.Normal.IsParallelTo(b.GetPolygonPlane().Normal)
+              || !Util.NearZero(plane.GetDistance(b.Contours[0].Points[0]))
+              || !boxA.IntersectsBounds(b.GetBBox()))
+            continue;
+          Poly2 pa = a.Contours[0].Flatten(plane);
+          Poly2 pb = b.Contours[0].Flatten(plane);
+          if (pa.IsIntersecting(pb))
+            return true;
+          foreach (Vector2 v in pb.Points)
+            if (pa.IsPointInside(v, touching, touching))
+              return true;
+          foreach (Vector2 v in pa.Points)
+            if (pb.IsPointInside(v, touching, touching))
+              return true;
+        }
+      }
+      return false;
+    }
+
+    /// <summary>
     /// Enumerator over the items; like the list's own, it fails once the list has changed.
     /// </summary>
     public new IPoly3ExEnumerator GetEnumerator()

@@ -54,6 +54,18 @@ namespace Torvolio.CyMath.Collections
       return list;
     }
 
+    /// <summary>
+    /// Replaces the items by copies of the source's items.
+    /// </summary>
+    public void CopyValuesFrom(Poly3List source)
+    {
+      if (source == this)
+        return;
+      this.Clear();
+      foreach (Poly3 v in source)
+        this.Add(v == null ? null : (Poly3)v.Clone());
+    }
+
     public virtual object Clone()
     {
       return this.Copy();

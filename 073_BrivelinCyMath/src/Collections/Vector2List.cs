@@ -187,6 +187,29 @@ namespace Torvolio.CyMath.Collections
       return true;
     }
 
+    /// <summary>
+    /// The points' tags in point order, for RestoreTags after an operation that rebuilds the
+    /// points.
+    /// </summary>
+    public object[] BackupTags()
+    {
+      object[] tags = new object[this.Count];
+      for (int i = 0; i < this.Count; i++)
+        tags[i] = this[i].Tag;
+      return tags;
+    }
+
+    /// <summary>
+    /// Gives the points the saved tags again, by index (surplus tags or points are left alone).
+    /// </summary>
+    public void RestoreTags(object[] tags)
+    {
+      if (tags == null)
+        return;
+      for (int i = 0; i < this.Count && i < tags.Length; i++)
+        this[i].Tag = tags[i];
+    }
+
     public void Transform(Matrix4 matrix)
     {
       foreach (Vector2 v in this)

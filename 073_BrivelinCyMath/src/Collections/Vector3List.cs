@@ -82,6 +82,18 @@ namespace Torvolio.CyMath.Collections
       return list;
     }
 
+    /// <summary>
+    /// Replaces the items by copies of the source's items.
+    /// </summary>
+    public void CopyValuesFrom(Vector3List source)
+    {
+      if (source == this)
+        return;
+      this.Clear();
+      foreach (Vector3 v in source)
+        this.Add(v == null ? null : new Vector3(v));
+    }
+
     public virtual object Clone()
     {
       return this.Copy();

@@ -130,5 +130,19 @@ namespace Torvolio.CyMath.Geo2D
         pRes.points.Add(new Vector2(sorted[0]));
       return pRes;
     }
+
+    /// <summary>
+    /// Mirrors every point at the axis. The winding turns over; callers that need the old one
+    /// call Revert afterwards.
+    /// </summary>
+    public void Mirror(Line2 axis)
+    {
+      foreach (Vector2 p in this.points)
+      {
+        Vector2 foot = axis.PerpendicularPoint(p);
+        p.x = 2.0 * foot.x - p.x;
+        p.y = 2.0 * foot.y - p.y;
+      }
+    }
   }
 }

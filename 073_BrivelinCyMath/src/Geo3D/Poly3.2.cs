@@ -61,5 +61,15 @@ namespace Torvolio.CyMath.Geo3D
       }
       return false;
     }
+
+    /// <summary>
+    /// Mirrors every point in plan at the axis (see Vector3.Mirror(Line3)); z stays. The winding
+    /// turns over; callers that need the old one call Revert afterwards.
+    /// </summary>
+    public void Mirror(Line3 axis)
+    {
+      foreach (Vector3 v in this.points)
+        v.Mirror(axis);
+    }
   }
 }

@@ -164,6 +164,15 @@ namespace Torvolio.CyMath.Geo3D
     }
 
     /// <summary>
+    /// Mirrors every contour in plan at the axis (see Poly3.Mirror); the windings turn over.
+    /// </summary>
+    public void Mirror(Line3 axis)
+    {
+      foreach (Poly3 p in contours)
+        p.Mirror(axis);
+    }
+
+    /// <summary>
     /// Rotates every contour by angle around the axis through center.
     /// </summary>
     public void Rotate(Vector3 center, Vector3 axis, double angle)

@@ -690,7 +690,7 @@ namespace Torvolio.CaltaRa.Elements
                     // The call receives the box. Here vector2 points from the last input point
                     // back to the one before it, and vector is the last input point, which is
                     // where the height below is sampled.
-                    this._stairModel.__n3ac291837ab1c889e7e56c2e(solid, null);
+                    this._stairModel.CutStartAndEnd(solid, null);
                     double height = 
                         this.ParentStory.LevelAtPos(vector,
                             StoryLevelType.FinishedFloorEvenWithoutRoom);
@@ -1169,15 +1169,15 @@ namespace Torvolio.CaltaRa.Elements
                 switch (props.StairType)
                 {
                     case eStairType.WoodenStaircase:
-                        return new ab.O(props);
+                        return new WoodenFlightStaircase(props);
                     case eStairType.SolidStaircase:
-                        return new ab.L(props);
+                        return new StraightFlight(props);
                     case eStairType.WoodenLanding:
                         return new L_WoodenTraditional(props);
                     case eStairType.SolidLanding:
                         return new L_SolidStair(props);
                     default:
-                        return new ab.L(props);
+                        return new StraightFlight(props);
                 }
             }
             catch (Exception message)

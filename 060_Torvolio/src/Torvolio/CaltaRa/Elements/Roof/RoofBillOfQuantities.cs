@@ -7,6 +7,7 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyNcStruct.Solids;
+using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Settings;
@@ -120,11 +121,11 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 NcNode nc = SolidObj.GetNcNodeRef(solid );
                 if (nc != null) {
                     if (string.Compare(nc.Name, "ShutteringBottom") == 0) {
-                        NcPage n = new NcPage(nc, eRefPageTyp.none);
+                        NcPage n = new NcPage(nc, eRefPageTyp.eNULL);
                         double d = n.sizeX * n.sizeY;
                         this.areaCorniceShutteringBottom += d;//m2
                     } else if (string.Compare(nc.Name, "VergeHORIBOARD") == 0) {
-                        NcPage n = new NcPage(nc, eRefPageTyp.none);
+                        NcPage n = new NcPage(nc, eRefPageTyp.eNULL);
                         double d = n.sizeX * n.sizeY;//below verge
                         this.areaCorniceShutteringVerge += d;//m2
                     }
