@@ -52,6 +52,8 @@ namespace Torvolio.CyCore
 		static readonly VisuSettings _settingsVisuDialog = new VisuSettings();
 
 		static readonly StringObjectDictionary _categoryDict = new StringObjectDictionary();
+		static readonly Categories _categories = new Categories();
+		static readonly TypeList _invisibleTypes = new TypeList();
 		static readonly BaseDictionary<Type, Type> _internalDict = new BaseDictionary<Type, Type>();
 		static V2DGridRadial _v2dRadialGrid = null;
 		static readonly CommonSettings _commonSettings = new CommonSettings();
@@ -256,6 +258,29 @@ namespace Torvolio.CyCore
 			get
 			{
 				return StringObjectDictionary.ReadOnly(_categoryDict);
+			}
+		}
+
+		/// <summary>
+		/// The object categories with their registered types (the same registrations as
+		/// CategoryDict, as category objects with sub types and sub categories).
+		/// </summary>
+		public static Categories Categories
+		{
+			get
+			{
+				return _categories;
+			}
+		}
+
+		/// <summary>
+		/// The types registered as not visible: every new view starts with them hidden.
+		/// </summary>
+		public static TypeList InvisibleTypes
+		{
+			get
+			{
+				return _invisibleTypes;
 			}
 		}
 
@@ -766,6 +791,12 @@ namespace Torvolio.CyCore
 				throw new BaseArgumentNullException("baseObjectName");
 			}
 
+			BaseObjectCategory objectCategory = _categories.FindCategoryByName(category, true);
+			if (!objectCategory.BaseObjectTypes.ContainsKey(baseObjectType))
+			{
+				objectCategory.BaseObjectTypes.Add(baseObjectType, baseObjectName);
+			}
+
 			// The first registration in a category creates its type dictionary; later ones add to
 			// the existing dictionary.
 			int i = _categoryDict.IndexOfKey(category);
@@ -783,6 +814,45 @@ namespace Torvolio.CyCore
 			{
 				sd2.Add(baseObjectType, baseObjectName);
 			}
+		}
+
+		/// <summary>
+		/// Registers the type in the category of that name (made when it does not exist yet);
+		/// a type that is not visible is hidden in every new view (see InvisibleTypes).
+		/// </summary>
+		public static void RegisterBaseObjectType(string category, Type baseObjectType, string baseObjectName, bool visible)
+		{
+			RegisterBaseObjectType(category, baseObjectType, baseObjectName);
+			if (!visible && !_invisibleTypes.Contains(baseObjectType))
+			{
+				_invisibleTypes.Add(baseObjectType);
+			}
+		}
+
+		public static void RegisterBaseObjectType(BaseObjectCategory category, Type baseObjectType, string baseObjectName)
+		{
+			RegisterBaseObjectType(category, baseObjectType, baseObjectName, true);
+		}
+
+		/// <summary>
+		/// Registers the type in the category object: a top level category joins Categories,
+		/// and the type is also registered under the category's name (CategoryDict).
+		/// </summary>
+		public static void RegisterBaseObjectType(BaseObjectCategory category, Type baseObjectType, string baseObjectName, bool visible)
+		{
+			if (category == null)
+			{
+				throw new BaseArgumentNullException("category");
+			}
+			if (category.Parent == null)
+			{
+				_categories.AddCategory(category);
+			}
+			if (baseObjectType != null && baseObjectName != null && !category.BaseObjectTypes.ContainsKey(baseObjectType))
+			{
+				category.BaseObjectTypes.Add(baseObjectType, baseObjectName);
+			}
+			RegisterBaseObjectType(category.Name, baseObjectType, baseObjectName, visible);
 		}
 
 		public static void RegisterInternalBaseObjectType(Type baseObjectType, Type parentObjectType)

@@ -26,6 +26,12 @@ namespace Torvolio.CyPlugIn
 
 		void RegisterBaseObjectType(string category, Type baseObjectType, string baseObjectName);
 
+		void RegisterBaseObjectType(string category, Type baseObjectType, string baseObjectName, bool visible);
+
+		void RegisterBaseObjectType(BaseObjectCategory category, Type baseObjectType, string baseObjectName);
+
+		void RegisterBaseObjectType(BaseObjectCategory category, Type baseObjectType, string baseObjectName, bool visible);
+
 		void RegisterBasePropertiesObject(BaseProperties baseProps);
 
 		/// <summary>

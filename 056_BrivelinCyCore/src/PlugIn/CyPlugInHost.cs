@@ -270,6 +270,21 @@ namespace Torvolio.CyCore.PlugIn
 			Application.RegisterBaseObjectType(category, baseObjectType, baseObjectName);
 		}
 
+		public void RegisterBaseObjectType(string category, Type baseObjectType, string baseObjectName, bool visible)
+		{
+			Application.RegisterBaseObjectType(category, baseObjectType, baseObjectName, visible);
+		}
+
+		public void RegisterBaseObjectType(BaseObjectCategory category, Type baseObjectType, string baseObjectName)
+		{
+			Application.RegisterBaseObjectType(category, baseObjectType, baseObjectName);
+		}
+
+		public void RegisterBaseObjectType(BaseObjectCategory category, Type baseObjectType, string baseObjectName, bool visible)
+		{
+			Application.RegisterBaseObjectType(category, baseObjectType, baseObjectName, visible);
+		}
+
 		public void RegisterBasePropertiesObject(BaseProperties baseProps)
 		{
 			Application.RegisterBasePropertiesObject(baseProps);

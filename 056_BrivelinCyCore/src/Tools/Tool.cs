@@ -51,6 +51,25 @@ namespace Torvolio.CyCore.Tools
 			Nestable
 		}
 
+		/// <summary>
+		/// The kinds of snap hits on objects a tool adjusts its point at (None: every hit the
+		/// view's snapping finds).
+		/// </summary>
+		[Flags]
+		public enum SnapOnObjectFlags
+		{
+			None = 0,
+			/// <summary>Points of objects: corners, start and end points, intersections.</summary>
+			Vertex = 0x01,
+			/// <summary>Lines of objects: edges, sides, reference lines.</summary>
+			Edge = 0x02,
+			/// <summary>Faces of objects (3D views).</summary>
+			Face = 0x04,
+			/// <summary>The object itself (a hit that is none of the above).</summary>
+			Object = 0x08,
+			All = Vertex | Edge | Face | Object
+		}
+
 		// protected fields, properties
 
 		protected Document document;
@@ -67,6 +86,7 @@ namespace Torvolio.CyCore.Tools
 		protected Vector3 lastTransferPoint;
 		protected SnapInfo snapInfo;
 		protected SnapInfo lastSnapInfo;
+		protected SnapOnObjectFlags adjustAtObjectFlags;
 		protected ContextMenu menu;
 		protected Vector3List toggleOffsets = new Vector3List();
 		protected int toggleIndex;
@@ -262,6 +282,15 @@ namespace Torvolio.CyCore.Tools
 
 		// properties for updating snap info
 
+
+		/// <summary>
+		/// The kinds of snap hits the tool's point is adjusted at (see SnapOnObjectFlags).
+		/// </summary>
+		public SnapOnObjectFlags AdjustAtObjectFlags
+		{
+			get { return adjustAtObjectFlags; }
+			set { adjustAtObjectFlags = value; }
+		}
 
 		public virtual SnapInfo SnapInfo
 		{
@@ -1804,6 +1833,35 @@ namespace Torvolio.CyCore.Tools
 		}
 
 
+		/// <summary>
+		/// Drops the snap hits whose kind adjustAtObjectFlags leaves out; true when a hit is left
+		/// (always, with None).
+		/// </summary>
+		bool KeepSnapsOnObject(SnapInfo info)
+		{
+			if (adjustAtObjectFlags == SnapOnObjectFlags.None)
+			{
+				return true;
+			}
+			info.RemoveAll(delegate(SnapData data)
+			{
+				switch (data.Type)
+				{
+					case SnapData.SnapType.Point:
+					case SnapData.SnapType.Intersection:
+						return (adjustAtObjectFlags & SnapOnObjectFlags.Vertex) == 0;
+					case SnapData.SnapType.Line:
+					case SnapData.SnapType.DynamicReferenceLine:
+						return (adjustAtObjectFlags & SnapOnObjectFlags.Edge) == 0;
+					case SnapData.SnapType.Plane:
+						return (adjustAtObjectFlags & SnapOnObjectFlags.Face) == 0;
+					default:
+						return (adjustAtObjectFlags & SnapOnObjectFlags.Object) == 0;
+				}
+			});
+			return info.Count > 0;
+		}
+
 		protected void UpdateSnapInfo()
 		{
 			// snapInfo is replaced by a new instance every call, so the previous result stays in
@@ -1817,7 +1875,7 @@ namespace Torvolio.CyCore.Tools
 			IViewMapGeo viewMapGeo = currentViewMap as IViewMapGeo;
 			if (viewMapGeo != null)
 			{
-				if (viewMapGeo.Snap(currentPoint, snapInfo))
+				if (viewMapGeo.Snap(currentPoint, snapInfo) && KeepSnapsOnObject(snapInfo))
 				{
 					if (restrictToWorkingPlane)
 					{

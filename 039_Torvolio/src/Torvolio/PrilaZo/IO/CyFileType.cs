@@ -34,6 +34,7 @@ namespace Torvolio.PrilaZo.IO {
         AEC,
         DrawIdent,
         NC_ROOF,
+        BrasaVelLibrary,
         Unknown = 98,
         Custom = 99,
     }

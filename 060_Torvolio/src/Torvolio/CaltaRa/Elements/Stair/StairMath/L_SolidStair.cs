@@ -75,7 +75,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                 CyMath.Vector3 e = new CyMath.Vector3(ply2.Points[ply2.Points.Count - 1]);
                                 CySolid.Solid s2 = new CySolid.Solid();
                                 pol3.Closed = true;
-                                s2.Sweep(pol3, vec, mProps.CutzStart, mProps.CutzStart, mProps.CutzStart);
+                                s2.Sweep(pol3, vec, mProps._idStep, mProps._idStep, mProps._idStep);
                                 CyMath.Matrix34 m = CyMath.Matrix34.FromTwoPointsInvers(s, e);
                                 s2.TextureMatrixInverted = m;
                                 solids.Add(s2);
@@ -88,7 +88,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                 vec = new CyMath.Vector3(0, 0, mProps.FlightpanelThickness);
                                 s2 = new CySolid.Solid();
                                 pol3.Closed = true;
-                                s2.Sweep(pol3, vec, mProps.CutzStart, mProps.CutzEnd, mProps.CutzEnd);
+                                s2.Sweep(pol3, vec, mProps._idStep, mProps._idIron1, mProps._idIron1);
                                 s2.TextureMatrixInverted = new CyMath.Matrix34(m);
                                 solids.Add(s2);
 
@@ -103,8 +103,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                         var z = 1.0;
                                         var l = mProps.StairWidth + 1.0;
                                         CySolid.Solid border = new CySolid.Solid();
-                                        border.Box(new CyMath.Vector3(l, l, z), mProps.CutzEnd,
-                                            mProps.CutzEnd, mProps.CutzEnd);
+                                        border.Box(new CyMath.Vector3(l, l, z), mProps._idIron1,
+                                            mProps._idIron1, mProps._idIron1);
                                         CyMath.Vector2 v1 = new CyMath.Vector2();
                                         nextElem.GetPositionXY(nextElem.StartX, ref v1);
                                         double levelZ = element.mLevelZ - mProps.FlightpanelThickness -
@@ -128,8 +128,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                         vec = new CyMath.Vector3(0, 0, 1.0);
                                         CySolid.Solid border = new CySolid.Solid();
                                         pol3.Closed = true;
-                                        border.Sweep(pol3, vec, mProps.CutzEnd,
-                                            mProps.CutzEnd, mProps.CutzEnd);
+                                        border.Sweep(pol3, vec, mProps._idIron1,
+                                            mProps._idIron1, mProps._idIron1);
                                         previousStair.mFlightSolid.Difference(border);
                                     }
                                 }

@@ -71,8 +71,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                                 CyMath.Vector3 e = new CyMath.Vector3(ply2.Points[ply2.Points.Count - 1]);
                                 CySolid.Solid s2 = new CySolid.Solid();
                                 pol3.Closed = true;
-                                s2.Sweep(pol3, vec, mProps.CutzWooden,
-                                    mProps.CutzWooden, mProps.CutzWooden);
+                                s2.Sweep(pol3, vec, mProps._idStair,
+                                    mProps._idStair, mProps._idStair);
                                 CyMath.Matrix34 m = CyMath.Matrix34.FromTwoPointsInvers(s, e);
                                 s2.TextureMatrixInverted = m;
                                 solids.Add(s2);

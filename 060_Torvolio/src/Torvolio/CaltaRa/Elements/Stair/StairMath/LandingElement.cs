@@ -174,7 +174,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 Vector3 start = points3DList[0];
                 Vector3 end = points3DList[points3DList.Count - 1];
                 RayXYZ dummyBaseAxis = new RayXYZ(start.x, start.y, end.x - start.x, end.y - start.y);
-                stringerTree.Root.CreateBeamNode(true, "ARC2", dummyBaseAxis, points3DList, crossSection, stairProp.cbe);
+                stringerTree.Root.CreateBeamNode(true, "ARC2", dummyBaseAxis, points3DList, crossSection, stairProp._idIronPlus);
                 SolidObjCollection solids = stringerTree.CreateSolids((NcNode)null);
                 if (solids != null)
                 {

@@ -606,7 +606,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 								Vector3List vector3List = new Vector3List();
 								vector3List.Add(new Vector3(vector3.x, vector3.y + num6, 0.0));
 								vector3List.Add(new Vector3(vector3.x, vector3.y + num7, 0.0));
-								NcNode ncNode2 = ncNode.CreateBeamNode(false, "ARC1", vector3List, poly, this.mProps.cbg);
+								NcNode ncNode2 = ncNode.CreateBeamNode(false, "ARC1", vector3List, poly, this.mProps._idHandrold1);
 								if (!Railing.WoodenHandrail)
 								{
 									Vector3 normal = this.GetLineNormal(lineFromSpline, matrix);
@@ -643,7 +643,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 									Vector3List vector3List2 = new Vector3List();
 									vector3List2.Add(new Vector3(vector4.x, vector4.y + num6, 0.0));
 									vector3List2.Add(new Vector3(vector4.x, vector4.y + num7, 0.0));
-									NcNode ncNode3 = ncNode.CreateBeamNode(false, "ARC1", vector3List2, poly, this.mProps.cbg);
+									NcNode ncNode3 = ncNode.CreateBeamNode(false, "ARC1", vector3List2, poly, this.mProps._idHandrold1);
 									Vector3 normal3 = this.GetLineNormal(lineFromSpline2, matrix);
 									PlanePN planePN3 = new PlanePN(matrix.MultPoint(vector3List2[1]), normal3 * -1.0);
 									CncSaws.CNC_PlaceSaw(ncNode3, planePN3.Point, planePN3, null, -Railing.HandrailThickness, false);
@@ -824,7 +824,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 													Vector3List vector3List = new Vector3List();
 													vector3List.Add(new Vector3(vector4.x, vector4.y, 0.0));
 													vector3List.Add(new Vector3(vector4.x, vector4.y + num3, 0.0));
-													NcNode ncNode2 = ncNode.CreateBeamNode(false, "ARC1", vector3List, poly, this.mProps.cbg);
+													NcNode ncNode2 = ncNode.CreateBeamNode(false, "ARC1", vector3List, poly, this.mProps._idHandrold1);
 													Vector3 normal = this.GetLineNormal(line, matrix);
 													PlanePN planePN = new PlanePN(matrix.MultPoint(vector3List[0]), normal);
 													PlanePN planePN2 = new PlanePN(matrix.MultPoint(vector3List[1]), normal * -1.0);
@@ -1106,21 +1106,21 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					RayXYZ guideLine = new RayXYZ(vector.x, vector.y, vector2.x - vector.x, vector2.y - vector.y);
 					// When there are no end pieces, the middle beam also serves as both start and
 					// end node.
-					ncNode = (ncNode2 = ncTree.Root.CreateBeamNode(true, "ARC2", guideLine, vector3List, poly, this.mProps.cbe));
+					ncNode = (ncNode2 = ncTree.Root.CreateBeamNode(true, "ARC2", guideLine, vector3List, poly, this.mProps._idIronPlus));
 				}
 				if (vector3List2.Count > 1)
 				{
 					Vector3 vector3 = vector3List2[0];
 					Vector3 vector4 = vector3List2[vector3List2.Count - 1];
 					RayXYZ guideLine2 = new RayXYZ(vector3.x, vector3.y, vector4.x - vector3.x, vector4.y - vector3.y);
-					ncNode = ncTree.Root.CreateBeamNode(true, "ARC1", guideLine2, vector3List2, poly, this.mProps.cbe);
+					ncNode = ncTree.Root.CreateBeamNode(true, "ARC1", guideLine2, vector3List2, poly, this.mProps._idIronPlus);
 				}
 				if (vector3List3.Count > 1)
 				{
 					Vector3 vector5 = vector3List3[0];
 					Vector3 vector6 = vector3List3[vector3List3.Count - 1];
 					RayXYZ guideLine3 = new RayXYZ(vector5.x, vector5.y, vector6.x - vector5.x, vector6.y - vector5.y);
-					ncNode2 = ncTree.Root.CreateBeamNode(true, "ARC3", guideLine3, vector3List3, poly, this.mProps.cbe);
+					ncNode2 = ncTree.Root.CreateBeamNode(true, "ARC3", guideLine3, vector3List3, poly, this.mProps._idIronPlus);
 				}
 				// Saw offsets at the start and end planes. A negative value pulls the cut back,
 				// for example by half a newel so the rail stops at the newel.

@@ -67,7 +67,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                     Vector3 vector2 = new Vector3(item2.Points[item2.Points.Count - 1]);
                     Solid solid = new Solid();
                     item2.Closed = true;
-                    solid.Sweep(item2, motionVector, mProps.cbj, mProps.cbj, mProps.cbj);
+                    solid.Sweep(item2, motionVector, mProps._idStep, mProps._idStep, mProps._idStep);
                     // The texture runs along the line from the outline's first point to its last.
                     solid.TextureMatrixInverted = Matrix34.FromTwoPointsInvers(vector, vector2);
                     solidCollList.Add(solid);
@@ -140,7 +140,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             {
                 if (!cfe)
                 {
-                    mProps.ccr();
+                    mProps.SetMaterial();
                 }
                 SolidCollList solidCollList = new SolidCollList();
                 // Without both borders and their steps nothing can be built; null tells the caller
@@ -155,7 +155,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 }
                 l flightBuilder = new l(this);
                 SolidCollList output;
-                Solid solid = flightBuilder.CreateStairSolid(mProps.cbi, out output);
+                Solid solid = flightBuilder.CreateStairSolid(mProps._idIron1, out output);
                 // The body is made level with the step tops, so it is lowered by the board
                 // thickness to sit under the boards.
                 Vector3 motion_vec = new Vector3(0.0, 0.0, 0.0 - mProps.StepThickness);
