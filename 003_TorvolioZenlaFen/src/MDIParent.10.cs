@@ -7,12 +7,15 @@ using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Editing.AssignProperties;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.Guides;
 using Torvolio.CyCore.Licensing;
 using Torvolio.CyCore.Measurement;
 using Torvolio.CyCore.Measuring;
+using Torvolio.CyCore.Sections;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Tools.MultiCopy;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
@@ -100,7 +103,7 @@ namespace Torvolio.ZenlaFen
                     break;
                 case "Licensing":
                     // The licensing dialog opens for any mouse button.
-                    RhinoPlugInDialog rhinoPlugInDialog = new RhinoPlugInDialog
+                    LicensingDialog rhinoPlugInDialog = new LicensingDialog
                     {
                     };
                     rhinoPlugInDialog.ShowDialog(this);
@@ -1878,14 +1881,14 @@ namespace Torvolio.ZenlaFen
                 // between two drawing points.
                 case "MoveSelection":   //Auswahl verschieben
                     if (buttons == MouseButtons.Left)
-                        document?.MoveSelection(spView, false);
+                        document?.cmdMoveSelection(spView, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "MoveSelectionPoint": //Auswahl verschieben zw. zwei Zeichnungspunkten
                     if (buttons == MouseButtons.Left)
-                        document?.MoveSelection(spView, true);
+                        document?.cmdMoveSelection(spView, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
@@ -1936,56 +1939,56 @@ namespace Torvolio.ZenlaFen
                 // cases below use the same flag pattern.
                 case "RotateSelectionViewPlane":    //drehen in Zeichnungsebene     
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelectionInViewPlane(spView, false);
+                        document?.cmdRotateSelectionInViewPlane(spView, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionPointViewPlane":   // Drehen in Zeichnungsebene: zwei Punkte
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelectionInViewPlane(spView, true);
+                        document?.cmdRotateSelectionInViewPlane(spView, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionXAxis":    // Drehen um x-Achse: Mittelpunkt
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelection(spView, AxisType.AXIS_X, false);
+                        document?.cmdRotateSelection(spView, Util.AxisType.X, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionXPointAxis": // Drehen um x-Achse: zwei Punkte
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelection(spView, AxisType.AXIS_X, true);
+                        document?.cmdRotateSelection(spView, Util.AxisType.X, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionYAxis":    // Drehen um y-Achse: Mittelpunkt
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelection(spView, AxisType.AXIS_Y, false);
+                        document?.cmdRotateSelection(spView, Util.AxisType.Y, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionYPointAxis": // Drehen um y-Achse: zwei Punkte
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelection(spView, AxisType.AXIS_Y, true);
+                        document?.cmdRotateSelection(spView, Util.AxisType.Y, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionZAxis":    // Drehen um z-Achse: Mittelpunkt
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelection(spView, AxisType.AXIS_Z, false);
+                        document?.cmdRotateSelection(spView, Util.AxisType.Z, false);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
                     break;
                 case "RotateSelectionZPointAxis": // Drehen um z-Achse: zwei Punkte
                     if (buttons == MouseButtons.Left)
-                        document?.RotateSelection(spView, AxisType.AXIS_Z, true);
+                        document?.cmdRotateSelection(spView, Util.AxisType.Z, true);
                     else if (buttons == MouseButtons.Right)
                     {
                     }
@@ -2002,9 +2005,9 @@ namespace Torvolio.ZenlaFen
                                 // changed, and then it is put back. The new priority is therefore
                                 // only set while the object is outside the view manager. This
                                 // holds for all four priority cases.
-                                document.ViewManRemove(tmp as BaseObject);
+                                document.ViewManRemove(tmp as BaseObject, true);
                                 tmp.DrawingPriority = 20;
-                                document.ViewManInsert(tmp as BaseObject);
+                                document.ViewManInsert(tmp as BaseObject, true);
                             }
                         }
                     }
@@ -2020,9 +2023,9 @@ namespace Torvolio.ZenlaFen
                         {
                             foreach (var tmp in selOb)
                             {
-                                document.ViewManRemove(tmp as BaseObject);
+                                document.ViewManRemove(tmp as BaseObject, true);
                                 tmp.DrawingPriority = 0;
-                                document.ViewManInsert(tmp as BaseObject);
+                                document.ViewManInsert(tmp as BaseObject, true);
                             }
                         }
                     }
@@ -2039,9 +2042,9 @@ namespace Torvolio.ZenlaFen
                         {
                             foreach (var tmp in selOb)
                             {
-                                document.ViewManRemove(tmp as BaseObject);
+                                document.ViewManRemove(tmp as BaseObject, true);
                                 tmp.DrawingPriority += 1;
-                                document.ViewManInsert(tmp as BaseObject);
+                                document.ViewManInsert(tmp as BaseObject, true);
                             }
                         }
                     }
@@ -2057,9 +2060,9 @@ namespace Torvolio.ZenlaFen
                         {
                             foreach (var tmp in selOb)
                             {
-                                document.ViewManRemove(tmp as BaseObject);
+                                document.ViewManRemove(tmp as BaseObject, true);
                                 tmp.DrawingPriority -= 1;
-                                document.ViewManInsert(tmp as BaseObject);
+                                document.ViewManInsert(tmp as BaseObject, true);
                             }
                         }
                     }

@@ -20,7 +20,7 @@ namespace Torvolio.PlugIns.DxfImport
 		public AcadDrawingLoader()
 		{
 			m_AcadFileTypes = new FileTypeDescriptionList(1);
-			m_AcadFileTypes.Add(new FileTypeDescription(ResourceHelper.GetString("strAcadFileDescription"), FileOperation.Read));
+			m_AcadFileTypes.Add(new FileTypeDescription(ResourceHelper.GetString("strAcadFileDescription"), 2));
 			// One file type description covers both extensions, so the loader is offered for .dxf
 			// and .dwg alike.
 			m_AcadFileTypes[0].Extensions[0] = ".dxf";

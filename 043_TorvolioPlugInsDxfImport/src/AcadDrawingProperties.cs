@@ -25,7 +25,7 @@ namespace Torvolio.PlugIns.DxfImport
 		/// </summary>
 		/// <param name="importData"> The import data object. </param>
 		public AcadDrawingProperties(AcadImportData importData)
-			: base(typeof(BAcadDrawing), BObject.Flags.Transfer)
+			: base(typeof(BAcadDrawing), 0)
 		{
 			// Factors start at 1.0, so the drawing stays unscaled until ReadDefaults or
 			// UpdateScaling changes them.

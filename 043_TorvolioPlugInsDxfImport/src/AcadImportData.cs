@@ -545,7 +545,7 @@ namespace Torvolio.PlugIns.DxfImport
             {
                 // The file is opened read-only. The document is always closed in finally, also
                 // after an error.
-                _doc = DxfImport.m_app.Documents.Open (m_fileName, true, string.Empty);
+                _doc = DxfImport.AcadApp.Documents.Open (m_fileName, true, string.Empty);
                 if (_doc != null)
                 {
                     _progressDialog.OverallText = ResourceHelper.GetString ("strProgressCreateLayer");

@@ -70,7 +70,7 @@ public class AcadImportDialog : CyDialog
     private ViewMap2D viewMap;
 
     public AcadImportDialog()
-        : base(DialogCreateFlags.Title | DialogCreateFlags.Close | DialogCreateFlags.CreatingScript | DialogCreateFlags.EvaluatingScript)
+        : base(DialogCreateFlags.None)
     {
         InitializeComponent();
         view.Loaded += View_Loaded;
@@ -100,7 +100,7 @@ public class AcadImportDialog : CyDialog
         }
 
         viewMap2D.ZoomAll();
-        viewMap2D.UpdateView(ViewUpdateReason.png, viewMap2D);
+        viewMap2D.UpdateView(ViewUpdateReason.InvalidateView, viewMap2D);
     }
 
     protected override void Dispose(bool disposing)
@@ -134,13 +134,13 @@ public class AcadImportDialog : CyDialog
         // events that call back here.
         if (updatingDialogData)
         {
-            return UpdateDialogDataResult.NoChanges;
+            return UpdateDialogDataResult.NoOperation;
         }
 
         AcadImportData acadImportData = base.Data as AcadImportData;
         if (acadImportData == null)
         {
-            return UpdateDialogDataResult.Error;
+            return UpdateDialogDataResult.DataInvalid;
         }
 
         updatingDialogData = true;
@@ -150,13 +150,13 @@ public class AcadImportDialog : CyDialog
         if (updateDialogData)
         {
             Preview();
-            result = UpdateDialogDataResult.DataChanged;
+            result = UpdateDialogDataResult.DataValidated;
         }
         else
         {
             blockListBox.BlockSelection = acadImportData.BlockList;
             layerListBox.LayerSelection = acadImportData.LayerList;
-            result = UpdateDialogDataResult.DialogChanged;
+            result = UpdateDialogDataResult.DialogUpdated;
         }
 
         // Not reset in a finally block, so an exception in Preview or in the list box setters
@@ -182,7 +182,7 @@ public class AcadImportDialog : CyDialog
         if (viewMap != null)
         {
             viewMap.OnMouseWheel(sender, e);
-            viewMap.UpdateView(ViewUpdateReason.png, viewMap);
+            viewMap.UpdateView(ViewUpdateReason.InvalidateView, viewMap);
         }
     }
 
@@ -200,7 +200,7 @@ public class AcadImportDialog : CyDialog
     {
         // Null-conditional calls keep key handling harmless before the view has loaded.
         viewMap?.ProcessDialogKey(e.KeyData);
-        viewMap?.UpdateView(ViewUpdateReason.po, viewMap);
+        viewMap?.UpdateView(ViewUpdateReason.InvalidateView, viewMap);
     }
 
     private void ImportOptionsSelector_ImportOptionsChanged(object sender, ImportOptionsChangedEventArgs e)
@@ -256,7 +256,7 @@ public class AcadImportDialog : CyDialog
         try
         {
             view.ClearView();
-            V2DObjectList v2DObjectList = acadImportData.CreateV2DObjectList(previewMode: true);
+            V2DObjectList v2DObjectList = acadImportData.CreateV2DObjectList(hardCenterObjects: true);
             view.Add(v2DObjectList, false, false);
         }
         finally
@@ -265,7 +265,7 @@ public class AcadImportDialog : CyDialog
             // only the final zoomed state is drawn once by Refresh. This runs in finally, so the
             // view is re-enabled even if building the object list fails.
             view.DisablePainting = true;
-            view.EnableUpdate(bForceUpdate: false);
+            view.EnableUpdate();
             view.ZoomAll();
             view.DisablePainting = false;
             view.Refresh();
@@ -333,7 +333,7 @@ public class AcadImportDialog : CyDialog
         numHeight.MaxValue = 2000000000.0;
         numHeight.Name = "numHeight";
         numHeight.Value = 1.0;
-        numHeight.ValueType = NumericValueType.Size;
+        numHeight.ValueType = NumericValueType.Length;
         numWidth.BackColor = System.Drawing.Color.Transparent;
         numWidth.Editable = false;
         numWidth.LabelWidth = 24;
@@ -341,7 +341,7 @@ public class AcadImportDialog : CyDialog
         numWidth.MaxValue = 2000000000.0;
         numWidth.Name = "numWidth";
         numWidth.Value = 1.0;
-        numWidth.ValueType = NumericValueType.Size;
+        numWidth.ValueType = NumericValueType.Length;
         resources.ApplyResources(lblHeight, "lblHeight");
         lblHeight.Name = "lblHeight";
         resources.ApplyResources(lblWidth, "lblWidth");

@@ -84,7 +84,7 @@ public class BAcadDrawing : BSymbol, ICustomTaskProvider
     {
         // The loader is looked up by the stored file name's extension; for other file types, or
         // with no drawing properties, the base restore runs without import data.
-        var importer = IOManager.IORegistry[CyFileType.Import].FindLoaderByExtension(fileName) as AcadDrawingLoader;
+        var importer = IOManager.IORegistry[CyFileType.Graphics2D].FindLoaderByExtension(fileName) as AcadDrawingLoader;
         AcadDrawingProperties drawingProps = DrawingProps;
         if (importer != null && drawingProps != null)
         {
@@ -92,7 +92,7 @@ public class BAcadDrawing : BSymbol, ICustomTaskProvider
             //it will be used to restore all blocks that are currently needed
             //this is necessary because a clone operation may not transfer all blocks used by the original object.
             //at this point all serialized blocks and all actually needed blocks are implicitly compared
-            importer.mImportData = drawingProps.ImportData;
+            importer.ImportData = drawingProps.ImportData;
         }
 
         // The finally block clears the import data even if restoring fails, so data from one
@@ -107,7 +107,7 @@ public class BAcadDrawing : BSymbol, ICustomTaskProvider
             //reset newData
             if (importer != null)
             {
-                importer.mImportData = null;
+                importer.ImportData = null;
             }
         }
     }
@@ -142,6 +142,6 @@ public class BAcadDrawing : BSymbol, ICustomTaskProvider
     {
         var tool = new ScaleDrawingTool(this, ResourceHelper.GetString("mnuAdjustScaling"));
         // The scaling tool is pushed and initialized at once on the document's tool stack.
-        objectDocument.ToolStack.Push(tool, bAutoInitTool: true);
+        objectDocument.ToolStack.Push(tool, true);
     }
 }

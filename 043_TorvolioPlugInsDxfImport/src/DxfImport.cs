@@ -74,10 +74,10 @@ namespace Torvolio.PlugIns.DxfImport
                 throw new InvalidHostAppException();
 
             PlugInMenuEntry menu1 = new PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"),
-                    MenuCategories.File, SubMenuCategories.Import,
+                    MenuCategories.File, SubMenuCategories.FileImport,
                     OnImportMenu, 0, null)
             {
-                Activate = MenuEntryActivation.Always
+                Activate = MenuEntryActivation.Active
             };
             plugInHost.MenuAddEntry(menu1);
             // The help menu entry is added only when the host resolves a help file path;
@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.DxfImport
             if (helpFilePath != null)
             {
                 PlugInMenuEntry menu2 = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"),
-                        MenuCategories.PlugIn, SubMenuCategories.PlugIn,
+                        MenuCategories.Help, SubMenuCategories.HelpPlugIn,
                         OnHelpMenu, 1, null);
                 plugInHost.MenuAddEntry(menu2);
             }
@@ -212,7 +212,7 @@ namespace Torvolio.PlugIns.DxfImport
                     MessageBox.Show(ResourceHelper.GetString("msgNoContent"), this.name, MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return;
                 }
-                if (acadImportData.ShowDialog(Application.MDIWindow, DialogCreateFlags.Resizable | DialogCreateFlags.Center | DialogCreateFlags.Title | DialogCreateFlags.NoMaximize) == DialogResult.OK)
+                if (acadImportData.ShowDialog(Application.MDIWindow, DialogCreateFlags.SizableArrow) == DialogResult.OK)
                 {
                     try
                     {
@@ -221,7 +221,7 @@ namespace Torvolio.PlugIns.DxfImport
                         acadImportData.BlockList.RestoreReferences(acadImportData.LayerList);
                         // The loader takes its settings from this field, so it has to be set
                         // before Load is called.
-                        acadDrawingLoader.hx = acadImportData;
+                        acadDrawingLoader.ImportData = acadImportData;
                         V2DObjectList v2DObjectList = acadDrawingLoader.Load(file);
                         if (v2DObjectList != null)
                         {
@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.DxfImport
                 return;
             // The user places the symbol interactively; Push hands the tool to the document's tool
             // stack.
-            Tool tool = new ToolPlaceSymbol(symbol, document, foil, symbol.GetTypeName(TypeNameCase.FirstUpper), Tool.ExclusiveMode.DialogsOnly);
+            Tool tool = new ToolPlaceSymbol(symbol, document, foil, symbol.GetTypeName(TypeNameCase.Singular), Tool.ExclusiveMode.Exclusive);
             document.ToolStack.Push(tool, true);
         }
     }
@@ -470,17 +470,17 @@ namespace Torvolio.PlugIns.DxfImport
     {
         private readonly BaseObject objectToScale;
         public ScaleDrawingTool(BaseObject objectToScale, string undoText) :
-        base(objectToScale.Document, objectToScale.Foil, undoText, null, ExclusiveMode.DialogsOnly, false)
+        base(objectToScale.Document, objectToScale.Foil, undoText, null, ExclusiveMode.Exclusive, false)
         {
             restrictToWorkingPlane = false;
             this.objectToScale = objectToScale;
-            cursor = new CursorStandard(this, CursorStandard.CursorType.Scale);
+            cursor = new CursorStandard(this, CursorStandard.CursorType.RubberLine);
         }
 
         protected override Tool.Result TransferPoint(Vector3 point)
         {
             Tool.Result result = base.TransferPoint(point);
-            if (result == Result.Ok)
+            if (result == Result.Done)
             {
                 // Measured length in drawing units; this is the denominator of the scale ratio.
                 double num = (this.CurrentPoint - StartPoint).Length;

@@ -5,7 +5,6 @@ using System.Runtime.Serialization;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
-using Torvolio.CyMath.Geo2D.Base;
 using Torvolio.CyCore.Serialization;
 using Torvolio.PlugIns.DxfImport.Entities;
 

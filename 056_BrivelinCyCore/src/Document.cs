@@ -1409,9 +1409,10 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// Pastes a fresh copy of the copy buffer, so the buffer stays intact for further pastes.
-		/// The pasted objects are then selected and a move tool is started on the active foil.
+		/// The pasted objects are then selected and a move tool is started on the active foil
+		/// (withReferencePoint: the move is given by a reference point and its target).
 		/// </summary>
-		public void Paste(IView view)
+		public void Paste(IView view, bool withReferencePoint = false)
 			{
 			try
 				{
@@ -1504,7 +1505,7 @@ namespace Torvolio.CyCore
 				ToolMove toolMove = new ToolMove(
 					this,
 					activeFoil,
-					false,
+					withReferencePoint,
 					false,
 					false);
 

@@ -24,5 +24,9 @@ namespace Torvolio.CyCore
 		bool IsMutableBy(Modifications modification);
 
 		Torvolio.CyMath.Geo2D.Poly2 GetPoly2D(ViewMan2D viewMan);
+
+		void Mirror(Torvolio.CyMath.Vector3 center, Torvolio.CyMath.Vector3 axis, bool createUndoEntry);
+
+		void Mirror(Torvolio.CyMath.Plane plane, bool createUndoEntry);
 	}
 }

@@ -1,5 +1,5 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
 Imports Brivelin.PlugIns
 Imports Brivelin.PlugIns.PsiTherm
 Imports Microsoft.VisualBasic.Compatibility

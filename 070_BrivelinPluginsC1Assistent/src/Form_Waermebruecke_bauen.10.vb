@@ -1,16 +1,16 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore.Forms
-Imports Brivelin.CyCore.Forms.Dialogs
-Imports Brivelin.CyGUI.Forms.Dialogs
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyGUI.Primitives
-Imports Brivelin.CyGUI.Graphics
-Imports Brivelin.CyMath.Geo2D.Poly2Op
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore.Forms
+Imports Torvolio.CyCore.Forms.Dialogs
+Imports Torvolio.CyGUI.Forms.Dialogs
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyGUI.Primitives
+Imports Torvolio.CyGUI.Graphics
+Imports Torvolio.CyMath.Geo2D.Poly2Op
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyPlugIn
+Imports Torvolio.CyPlugIn
 Imports Microsoft.VisualBasic.Compatibility
 
 

@@ -1,15 +1,15 @@
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore
-Imports Brivelin.CyCore.Nodes
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CyCore.Nodes
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.PlugIns.C1Class
 Imports Brivelin.PlugIns.PsiTherm.PsiDetail
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -236,7 +236,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Masskette_einfuegen(PsiT_Detail, Punkt(222), Punkt(223), -0.3, "AD")
             End If
 
-            Text_einfuegen(PsiT_Detail, Punkt(210), My.Resources.Text_Beheizt, Brivelin.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(PsiT_Detail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
             Text_einfuegen(PsiT_Detail, Punkt(212), My.Resources.Name_Auswahl_107_011, HAlignment.Center)
 
             ' Numbered flags appear only when Beschriftung is set; flags 1 to 3 are marked "OW"

@@ -1,10 +1,10 @@
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Public Class Form_Waermebruecke_bauen

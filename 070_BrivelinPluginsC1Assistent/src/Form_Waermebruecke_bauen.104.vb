@@ -1,11 +1,11 @@
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
 Imports System
 Imports System.Math

@@ -19,7 +19,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' polygon below reads them.
             Detail_108003_Abmessungen()
 
-            Dim viw As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView
+            Dim viw As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView
             Dim psiv As Brivelin.PlugIns.PsiTherm.IPsiDetailElement = Brivelin.PlugIns.PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(viw, 20)
 
             ' If no view was created, the form stays open and nothing is drawn.
@@ -27,51 +27,51 @@ Partial Public Class Form_Waermebruecke_bauen
                 Return
             End If
 
-            Dim Material_aussen As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            Dim Material_Daemmung_2 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Material_Daemmung_3 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim Material_Daemmung_4 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
-            Dim Material_Daemmung_5 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim Material_Daemmung_6 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
-            Dim Material_innen As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
-            Dim Material_unsichtbar_1 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(2).AecMaterial
-            Dim Material_unsichtbar_2 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
+            Dim Material_aussen As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim Material_Daemmung_2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Material_Daemmung_3 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim Material_Daemmung_4 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim Material_Daemmung_5 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim Material_Daemmung_6 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim Material_innen As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
+            Dim Material_unsichtbar_1 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(2).AecMaterial
+            Dim Material_unsichtbar_2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
 
             '---------------------------------------------------------------------
 
-            Dim m1 As New Brivelin.CyMath.Geo2D.Poly2 : m1.AddPoint(Punkt(0)) : m1.AddPoint(Punkt(1)) : m1.AddPoint(Punkt(2)) : m1.AddPoint(Punkt(3)) : m1.AddPoint(Punkt(4)) : m1.AddPoint(Punkt(5)) : psiv.CreateHeatArea(m1, Material_aussen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Normal)
-            Dim m2 As New Brivelin.CyMath.Geo2D.Poly2 : m2.AddPoint(Punkt(10)) : m2.AddPoint(Punkt(11)) : m2.AddPoint(Punkt(12)) : m2.AddPoint(Punkt(13)) : psiv.CreateHeatArea(m2, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense)
-            Dim m3 As New Brivelin.CyMath.Geo2D.Poly2 : m3.AddPoint(Punkt(30)) : m3.AddPoint(Punkt(31)) : m3.AddPoint(Punkt(32)) : m3.AddPoint(Punkt(33)) : psiv.CreateHeatArea(m3, Material_Daemmung_3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Normal)
-            Dim m4 As New Brivelin.CyMath.Geo2D.Poly2 : m4.AddPoint(Punkt(50)) : m4.AddPoint(Punkt(51)) : m4.AddPoint(Punkt(52)) : m4.AddPoint(Punkt(53)) : psiv.CreateHeatArea(m4, Material_Daemmung_4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense)
-            Dim m5 As New Brivelin.CyMath.Geo2D.Poly2 : m5.AddPoint(Punkt(60)) : m5.AddPoint(Punkt(61)) : m5.AddPoint(Punkt(62)) : m5.AddPoint(Punkt(63)) : psiv.CreateHeatArea(m5, Material_innen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
-            Dim m6 As New Brivelin.CyMath.Geo2D.Poly2 : m6.AddPoint(Punkt(110)) : m6.AddPoint(Punkt(111)) : m6.AddPoint(Punkt(112)) : m6.AddPoint(Punkt(113)) : psiv.CreateHeatArea(m6, Material_unsichtbar_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse) : Daemmung_einfuegen(psiv, Punkt(110), Punkt(113), Punkt(111))
+            Dim m1 As New Torvolio.CyMath.Geo2D.Poly2 : m1.AddPoint(Punkt(0)) : m1.AddPoint(Punkt(1)) : m1.AddPoint(Punkt(2)) : m1.AddPoint(Punkt(3)) : m1.AddPoint(Punkt(4)) : m1.AddPoint(Punkt(5)) : psiv.CreateHeatArea(m1, Material_aussen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Normal)
+            Dim m2 As New Torvolio.CyMath.Geo2D.Poly2 : m2.AddPoint(Punkt(10)) : m2.AddPoint(Punkt(11)) : m2.AddPoint(Punkt(12)) : m2.AddPoint(Punkt(13)) : psiv.CreateHeatArea(m2, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense)
+            Dim m3 As New Torvolio.CyMath.Geo2D.Poly2 : m3.AddPoint(Punkt(30)) : m3.AddPoint(Punkt(31)) : m3.AddPoint(Punkt(32)) : m3.AddPoint(Punkt(33)) : psiv.CreateHeatArea(m3, Material_Daemmung_3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Normal)
+            Dim m4 As New Torvolio.CyMath.Geo2D.Poly2 : m4.AddPoint(Punkt(50)) : m4.AddPoint(Punkt(51)) : m4.AddPoint(Punkt(52)) : m4.AddPoint(Punkt(53)) : psiv.CreateHeatArea(m4, Material_Daemmung_4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense)
+            Dim m5 As New Torvolio.CyMath.Geo2D.Poly2 : m5.AddPoint(Punkt(60)) : m5.AddPoint(Punkt(61)) : m5.AddPoint(Punkt(62)) : m5.AddPoint(Punkt(63)) : psiv.CreateHeatArea(m5, Material_innen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
+            Dim m6 As New Torvolio.CyMath.Geo2D.Poly2 : m6.AddPoint(Punkt(110)) : m6.AddPoint(Punkt(111)) : m6.AddPoint(Punkt(112)) : m6.AddPoint(Punkt(113)) : psiv.CreateHeatArea(m6, Material_unsichtbar_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse) : Daemmung_einfuegen(psiv, Punkt(110), Punkt(113), Punkt(111))
 
-            Dim a1 As New Brivelin.CyMath.Geo2D.Poly2 : a1.AddPoint(Punkt(120)) : a1.AddPoint(Punkt(121)) : a1.AddPoint(Punkt(122)) : a1.AddPoint(Punkt(123)) : psiv.CreateHeatArea(a1, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
-            Dim a2 As New Brivelin.CyMath.Geo2D.Poly2 : a2.AddPoint(Punkt(70)) : a2.AddPoint(Punkt(71)) : a2.AddPoint(Punkt(72)) : a2.AddPoint(Punkt(73)) : psiv.CreateHeatArea(a2, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense) : Daemmung_einfuegen(psiv, Punkt(71), Punkt(70), Punkt(72))
-            Dim a3 As New Brivelin.CyMath.Geo2D.Poly2 : a3.AddPoint(Punkt(80)) : a3.AddPoint(Punkt(81)) : a3.AddPoint(Punkt(82)) : a3.AddPoint(Punkt(83)) : psiv.CreateHeatArea(a3, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense) : Daemmung_einfuegen(psiv, Punkt(81), Punkt(80), Punkt(82))
-            Dim a4 As New Brivelin.CyMath.Geo2D.Poly2 : a4.AddPoint(Punkt(90)) : a4.AddPoint(Punkt(91)) : a4.AddPoint(Punkt(92)) : a4.AddPoint(Punkt(93)) : psiv.CreateHeatArea(a4, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
-            Dim a5 As New Brivelin.CyMath.Geo2D.Poly2 : a5.AddPoint(Punkt(100)) : a5.AddPoint(Punkt(101)) : a5.AddPoint(Punkt(102)) : a5.AddPoint(Punkt(103)) : psiv.CreateHeatArea(a5, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
+            Dim a1 As New Torvolio.CyMath.Geo2D.Poly2 : a1.AddPoint(Punkt(120)) : a1.AddPoint(Punkt(121)) : a1.AddPoint(Punkt(122)) : a1.AddPoint(Punkt(123)) : psiv.CreateHeatArea(a1, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
+            Dim a2 As New Torvolio.CyMath.Geo2D.Poly2 : a2.AddPoint(Punkt(70)) : a2.AddPoint(Punkt(71)) : a2.AddPoint(Punkt(72)) : a2.AddPoint(Punkt(73)) : psiv.CreateHeatArea(a2, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense) : Daemmung_einfuegen(psiv, Punkt(71), Punkt(70), Punkt(72))
+            Dim a3 As New Torvolio.CyMath.Geo2D.Poly2 : a3.AddPoint(Punkt(80)) : a3.AddPoint(Punkt(81)) : a3.AddPoint(Punkt(82)) : a3.AddPoint(Punkt(83)) : psiv.CreateHeatArea(a3, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense) : Daemmung_einfuegen(psiv, Punkt(81), Punkt(80), Punkt(82))
+            Dim a4 As New Torvolio.CyMath.Geo2D.Poly2 : a4.AddPoint(Punkt(90)) : a4.AddPoint(Punkt(91)) : a4.AddPoint(Punkt(92)) : a4.AddPoint(Punkt(93)) : psiv.CreateHeatArea(a4, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
+            Dim a5 As New Torvolio.CyMath.Geo2D.Poly2 : a5.AddPoint(Punkt(100)) : a5.AddPoint(Punkt(101)) : a5.AddPoint(Punkt(102)) : a5.AddPoint(Punkt(103)) : psiv.CreateHeatArea(a5, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
 
             '---------------------------------------------------------------------
 
-            Dim l1 As New Brivelin.CyMath.Geo2D.Poly2 : l1.AddPoint(Punkt(32)) : l1.AddPoint(Punkt(31)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
-            Dim l2 As New Brivelin.CyMath.Geo2D.Poly2 : l2.AddPoint(Punkt(31)) : l2.AddPoint(Punkt(73)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Dim l1 As New Torvolio.CyMath.Geo2D.Poly2 : l1.AddPoint(Punkt(32)) : l1.AddPoint(Punkt(31)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Dim l2 As New Torvolio.CyMath.Geo2D.Poly2 : l2.AddPoint(Punkt(31)) : l2.AddPoint(Punkt(73)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' Both indoor boundaries start at the inner corner Punkt(0). One runs along the
             ' ceiling underside and the other down the wall face.
-            Dim l3 As New Brivelin.CyMath.Geo2D.Poly2 : l3.AddPoint(Punkt(0)) : l3.AddPoint(Punkt(1)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
-            Dim l4 As New Brivelin.CyMath.Geo2D.Poly2 : l4.AddPoint(Punkt(0)) : l4.AddPoint(Punkt(5)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Dim l3 As New Torvolio.CyMath.Geo2D.Poly2 : l3.AddPoint(Punkt(0)) : l3.AddPoint(Punkt(1)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Dim l4 As New Torvolio.CyMath.Geo2D.Poly2 : l4.AddPoint(Punkt(0)) : l4.AddPoint(Punkt(5)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '---------------------------------------------------------------------
 
-            Dim s1 As Brivelin.CyMath.Vector2 = Punkt(200)
-            Dim e1 As Brivelin.CyMath.Vector2 = Punkt(201)
+            Dim s1 As Torvolio.CyMath.Vector2 = Punkt(200)
+            Dim e1 As Torvolio.CyMath.Vector2 = Punkt(201)
             ' The section ends and the Wirkungslaenge index must stay paired: U1 goes with index 1
             ' and U2 with index 2.
             psiv.CreateUValueSection(s1, e1, "U1", Wirkungslaenge(1), 1)
 
-            Dim s2 As Brivelin.CyMath.Vector2 = Punkt(202)
-            Dim e2 As Brivelin.CyMath.Vector2 = Punkt(203)
+            Dim s2 As Torvolio.CyMath.Vector2 = Punkt(202)
+            Dim e2 As Torvolio.CyMath.Vector2 = Punkt(203)
             psiv.CreateUValueSection(s2, e2, "U2", Wirkungslaenge(2), 1)
 
             '---------------------------------------------------------------------
@@ -90,8 +90,8 @@ Partial Public Class Form_Waermebruecke_bauen
 
             '---------------------------------------------------------------------
 
-            Text_einfuegen(psiv, Punkt(210), My.Resources.Text_Beheizt, Brivelin.CyGUI.Drawing.HAlignment.Center)
-            Text_einfuegen(psiv, Punkt(212), My.Resources.Name_Auswahl_108_003, Brivelin.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(psiv, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(psiv, Punkt(212), My.Resources.Name_Auswahl_108_003, Torvolio.CyGUI.Drawing.HAlignment.Center)
 
             ' Layer flags are drawn only when Beschriftung is True.
             If Beschriftung = True Then
@@ -105,7 +105,7 @@ Partial Public Class Form_Waermebruecke_bauen
             '---------------------------------------------------------------------
 
             psiv.ZoomAll()
-            Brivelin.CyCore.Application.OnMdiChildActivate(psiv.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(psiv.ParentView)
             Me.Close()
         Catch ex As Exception
             MsgBox(ex.Message + " / " + ex.StackTrace)
@@ -118,7 +118,7 @@ Partial Public Class Form_Waermebruecke_bauen
     ''' </summary>
     Private Sub Detail_108004_Setzen()
         Dim Anzahl_Schichten As Integer
-        Dim Material(10) As Brivelin.CyAEC.Materials.IAECMaterial
+        Dim Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Berechungsart_Setzen(1, False, False, False, False, False, False)
 
@@ -127,12 +127,12 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialdicke_aktivieren(Anzahl_Schichten)
         ' Layers 1 and 4 both use the plaster material, and layers 3 and 6 both use Multipor. The
         ' selector for layer 4 is still initialised independently.
-        Material(1) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material(2) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
-        Material(3) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
-        Material(4) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material(5) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Dach_YTONG)
-        Material(6) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
+        Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
+        Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
+        Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Dach_YTONG)
+        Material(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
         ' Index 0 of Auswahl_Material is not initialised by this loop.
         For Anzahl As Integer = 1 To Anzahl_Schichten
             Auswahl_Material(Anzahl).InitMaterialSelector(Material(Anzahl))
@@ -188,104 +188,104 @@ Partial Public Class Form_Waermebruecke_bauen
         ReDim Wirkungslaenge(2)
         '----------------------------------------------------------------
 
-        Punkt(0) = New Brivelin.CyMath.Vector2(0 + 0, 0 + 0)
-        Punkt(1) = New Brivelin.CyMath.Vector2(0 + dZ, 0 + 0)
-        Punkt(2) = New Brivelin.CyMath.Vector2(0 + dZ, 0 + Dicke_1)
-        Punkt(3) = New Brivelin.CyMath.Vector2(0 - Dicke_1, 0 + Dicke_1)
-        Punkt(4) = New Brivelin.CyMath.Vector2(0 - Dicke_1, 0 - dZ)
-        Punkt(5) = New Brivelin.CyMath.Vector2(0 + 0, 0 - dZ)
+        Punkt(0) = New Torvolio.CyMath.Vector2(0 + 0, 0 + 0)
+        Punkt(1) = New Torvolio.CyMath.Vector2(0 + dZ, 0 + 0)
+        Punkt(2) = New Torvolio.CyMath.Vector2(0 + dZ, 0 + Dicke_1)
+        Punkt(3) = New Torvolio.CyMath.Vector2(0 - Dicke_1, 0 + Dicke_1)
+        Punkt(4) = New Torvolio.CyMath.Vector2(0 - Dicke_1, 0 - dZ)
+        Punkt(5) = New Torvolio.CyMath.Vector2(0 + 0, 0 - dZ)
 
-        Punkt(10) = New Brivelin.CyMath.Vector2(0 - Dicke_1, 0 + Dicke_1)
-        Punkt(11) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 + Dicke_1)
-        Punkt(12) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 - dZ)
-        Punkt(13) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + 0), 0 - dZ)
+        Punkt(10) = New Torvolio.CyMath.Vector2(0 - Dicke_1, 0 + Dicke_1)
+        Punkt(11) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 + Dicke_1)
+        Punkt(12) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 - dZ)
+        Punkt(13) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + 0), 0 - dZ)
 
-        Punkt(20) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(21) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(22) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 - dZ)
-        Punkt(23) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 - dZ)
+        Punkt(20) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(21) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(22) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 - dZ)
+        Punkt(23) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 - dZ)
 
-        Punkt(30) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(31) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3 + Dicke_4), 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(32) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3 + Dicke_4), 0 - dZ)
-        Punkt(33) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 - dZ)
+        Punkt(30) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(31) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3 + Dicke_4), 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(32) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3 + Dicke_4), 0 - dZ)
+        Punkt(33) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3), 0 - dZ)
 
         ' The slab (layer 5) reaches Extra_H past the plaster into the wall. It bears on layer 2,
         ' whose polygon ends at y = Dicke_1.
-        Punkt(50) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1)
-        Punkt(51) = New Brivelin.CyMath.Vector2(0 + dZ, 0 + Dicke_1)
-        Punkt(52) = New Brivelin.CyMath.Vector2(0 + dZ, 0 + Dicke_1 + Dicke_5)
-        Punkt(53) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1 + Dicke_5)
+        Punkt(50) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1)
+        Punkt(51) = New Torvolio.CyMath.Vector2(0 + dZ, 0 + Dicke_1)
+        Punkt(52) = New Torvolio.CyMath.Vector2(0 + dZ, 0 + Dicke_1 + Dicke_5)
+        Punkt(53) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1 + Dicke_5)
 
         ' This fills the rest of the wall thickness beside the slab end, from the bearing edge out
         ' to the outer face of layer 2.
-        Punkt(60) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1)
-        Punkt(61) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 + Dicke_1)
-        Punkt(62) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 + Dicke_1 + Dicke_5)
-        Punkt(63) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1 + Dicke_5)
+        Punkt(60) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1)
+        Punkt(61) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 + Dicke_1)
+        Punkt(62) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2), 0 + Dicke_1 + Dicke_5)
+        Punkt(63) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Extra_H), 0 + Dicke_1 + Dicke_5)
 
-        Punkt(70) = New Brivelin.CyMath.Vector2(0 + dZ, 0 + Dicke_1 + Dicke_5)
-        Punkt(71) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5)
-        Punkt(72) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(73) = New Brivelin.CyMath.Vector2(0 + dZ, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(70) = New Torvolio.CyMath.Vector2(0 + dZ, 0 + Dicke_1 + Dicke_5)
+        Punkt(71) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5)
+        Punkt(72) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(73) = New Torvolio.CyMath.Vector2(0 + dZ, 0 + Dicke_1 + Dicke_5 + Dicke_6)
 
         ' Layer 6 above the slab is split into three parts. A strip 0.2 wide sits at the right end
         ' (70-73), and a middle part (80-83) lies between two gaps of width Extra_T (90-93 and
         ' 100-103). The middle part's x-range depends on dZ, Dicke_1 and Dicke_2.
-        Punkt(80) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5)
-        Punkt(81) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5)
-        Punkt(82) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(83) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(80) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5)
+        Punkt(81) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5)
+        Punkt(82) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(83) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
 
-        Punkt(90) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5)
-        Punkt(91) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5)
-        Punkt(92) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(93) = New Brivelin.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(90) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5)
+        Punkt(91) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5)
+        Punkt(92) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2 - Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(93) = New Torvolio.CyMath.Vector2(0 + dZ - 0.2, 0 + Dicke_1 + Dicke_5 + Dicke_6)
 
-        Punkt(100) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5)
-        Punkt(101) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 + Dicke_1 + Dicke_5)
-        Punkt(102) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 + Dicke_1 + Dicke_5 + Dicke_6)
-        Punkt(103) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(100) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5)
+        Punkt(101) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 + Dicke_1 + Dicke_5)
+        Punkt(102) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + 0, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(103) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2) + Extra_T, 0 + Dicke_1 + Dicke_5 + Dicke_6)
 
         ' The U1 section is horizontal at half of dZ below the ceiling. It runs from the inner
         ' face to the outer face of layer 4.
-        Punkt(200) = New Brivelin.CyMath.Vector2(0 + 0, 0 - dZ / 2)
-        Punkt(201) = New Brivelin.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3 + Dicke_4), 0 - dZ / 2)
+        Punkt(200) = New Torvolio.CyMath.Vector2(0 + 0, 0 - dZ / 2)
+        Punkt(201) = New Torvolio.CyMath.Vector2(0 - (Dicke_1 + Dicke_2 + Dicke_3 + Dicke_4), 0 - dZ / 2)
         ' The U2 section is vertical at x = dZ / 2. It runs from the ceiling underside to the top
         ' surface.
-        Punkt(202) = New Brivelin.CyMath.Vector2(0 + dZ / 2, 0 + 0)
-        Punkt(203) = New Brivelin.CyMath.Vector2(0 + dZ / 2, 0 + Dicke_1 + Dicke_5 + Dicke_6)
+        Punkt(202) = New Torvolio.CyMath.Vector2(0 + dZ / 2, 0 + 0)
+        Punkt(203) = New Torvolio.CyMath.Vector2(0 + dZ / 2, 0 + Dicke_1 + Dicke_5 + Dicke_6)
         '----------------------------------------------------------------
 
-        Punkt(210) = New Brivelin.CyMath.Vector2(0 + dZ / 2, 0 - dZ / 2)
+        Punkt(210) = New Torvolio.CyMath.Vector2(0 + dZ / 2, 0 - dZ / 2)
         ' The title sits 0.5 above the top surface, halfway between the outer face and the right
         ' edge.
-        Punkt(212) = New Brivelin.CyMath.Vector2((Punkt(31).x + Punkt(70).x) / 2, Punkt(73).y + 0.5)
+        Punkt(212) = New Torvolio.CyMath.Vector2((Punkt(31).x + Punkt(70).x) / 2, Punkt(73).y + 0.5)
         '----------------------------------------------------------------
-        Punkt(220) = New Brivelin.CyMath.Vector2(Punkt(32).x, Punkt(32).y)
-        Punkt(221) = New Brivelin.CyMath.Vector2(Punkt(31).x, Punkt(31).y)
-        Punkt(222) = New Brivelin.CyMath.Vector2(Punkt(31).x, Punkt(31).y)
-        Punkt(223) = New Brivelin.CyMath.Vector2(Punkt(73).x, Punkt(73).y)
+        Punkt(220) = New Torvolio.CyMath.Vector2(Punkt(32).x, Punkt(32).y)
+        Punkt(221) = New Torvolio.CyMath.Vector2(Punkt(31).x, Punkt(31).y)
+        Punkt(222) = New Torvolio.CyMath.Vector2(Punkt(31).x, Punkt(31).y)
+        Punkt(223) = New Torvolio.CyMath.Vector2(Punkt(73).x, Punkt(73).y)
         '----------------------------------------------------------------
-        Punkt(240) = New Brivelin.CyMath.Vector2(Punkt(0).x - Dicke_1 / 2, 0 - dZ / 2 + 0.1)
-        Punkt(241) = New Brivelin.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.1)
+        Punkt(240) = New Torvolio.CyMath.Vector2(Punkt(0).x - Dicke_1 / 2, 0 - dZ / 2 + 0.1)
+        Punkt(241) = New Torvolio.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.1)
 
-        Punkt(242) = New Brivelin.CyMath.Vector2(Punkt(0).x - Dicke_1 - Dicke_2 / 2, 0 - dZ / 2 + 0.18)
-        Punkt(243) = New Brivelin.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.18)
+        Punkt(242) = New Torvolio.CyMath.Vector2(Punkt(0).x - Dicke_1 - Dicke_2 / 2, 0 - dZ / 2 + 0.18)
+        Punkt(243) = New Torvolio.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.18)
 
-        Punkt(244) = New Brivelin.CyMath.Vector2(Punkt(0).x - Dicke_1 - Dicke_2 - Dicke_3 / 2, 0 - dZ / 2 + 0.26)
-        Punkt(245) = New Brivelin.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.26)
+        Punkt(244) = New Torvolio.CyMath.Vector2(Punkt(0).x - Dicke_1 - Dicke_2 - Dicke_3 / 2, 0 - dZ / 2 + 0.26)
+        Punkt(245) = New Torvolio.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.26)
 
-        Punkt(246) = New Brivelin.CyMath.Vector2(Punkt(0).x - Dicke_1 - Dicke_2 - Dicke_3 - Dicke_4 / 2, 0 - dZ / 2 + 0.34)
-        Punkt(247) = New Brivelin.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.34)
+        Punkt(246) = New Torvolio.CyMath.Vector2(Punkt(0).x - Dicke_1 - Dicke_2 - Dicke_3 - Dicke_4 / 2, 0 - dZ / 2 + 0.34)
+        Punkt(247) = New Torvolio.CyMath.Vector2(Punkt(0).x + +0.125, 0 - dZ / 2 + 0.34)
 
         ' The leaders for layers 5 and 6 are vertical at x offsets 0.1 and 0.18 apart. They end
         ' 0.2 below the ceiling.
-        Punkt(248) = New Brivelin.CyMath.Vector2(dZ / 2 + 0.1, Punkt(1).y + Dicke_1 + Dicke_5 / 2)
-        Punkt(249) = New Brivelin.CyMath.Vector2(dZ / 2 + 0.1, Punkt(1).y - 0.2)
+        Punkt(248) = New Torvolio.CyMath.Vector2(dZ / 2 + 0.1, Punkt(1).y + Dicke_1 + Dicke_5 / 2)
+        Punkt(249) = New Torvolio.CyMath.Vector2(dZ / 2 + 0.1, Punkt(1).y - 0.2)
 
-        Punkt(250) = New Brivelin.CyMath.Vector2(dZ / 2 + 0.18, Punkt(1).y + Dicke_1 + Dicke_5 + Dicke_6 / 2)
-        Punkt(251) = New Brivelin.CyMath.Vector2(dZ / 2 + 0.18, Punkt(1).y - 0.2)
+        Punkt(250) = New Torvolio.CyMath.Vector2(dZ / 2 + 0.18, Punkt(1).y + Dicke_1 + Dicke_5 + Dicke_6 / 2)
+        Punkt(251) = New Torvolio.CyMath.Vector2(dZ / 2 + 0.18, Punkt(1).y - 0.2)
         '----------------------------------------------------------------
         Wirkungslaenge(1) = Punkt_Abstand(Punkt(220), Punkt(221))
         ' Punkt(222) to Punkt(223) spans the top surface from the outer wall face to the right

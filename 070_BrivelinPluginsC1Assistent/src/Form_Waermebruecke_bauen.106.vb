@@ -1,17 +1,17 @@
 Imports Brivelin.Plugins.BauteilAssistent.GUI
 
-Imports Brivelin.PrilaZo
-Imports Brivelin.PrilaZo.Base.Algebra
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyMath.Geo3D
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.PrilaZo
+Imports Torvolio.PrilaZo.Base.Algebra
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyMath.Geo3D
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC.Wufi
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa.Wufi
 
 Imports Brivelin.PlugIns.PsiTherm
 

@@ -1,13 +1,13 @@
 Imports System.Drawing.Imaging
-Imports Brivelin.CyGUI.WinForms
+Imports Torvolio.CyGUI.WinForms
 Imports System.Math
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyCore
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -7,9 +7,9 @@ Imports System.Windows.Forms
 Imports DevComponents.DotNetBar
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyPlugIn
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyPlugIn
 
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -1,10 +1,10 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Public Class Form_Waermebruecke_bauen
@@ -29,7 +29,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Abmessungen initialisieren
             Detail_108023_Abmessungen()
 
-            Dim currentView As IView = Brivelin.CyCore.Application.ActiveView
+            Dim currentView As IView = Torvolio.CyCore.Application.ActiveView
             Dim Detail As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(currentView, 20)
             ' Returning here leaves the form open with nothing created.
             If (Detail Is Nothing) Then Return
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Detail.ZoomAll()
 
             ' Neue geänderte View aufrufen
-            Brivelin.CyCore.Application.OnMdiChildActivate(Detail.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(Detail.ParentView)
 
             ' Closes only after every element was added. On an exception the form stays open, so
             ' the user can retry.

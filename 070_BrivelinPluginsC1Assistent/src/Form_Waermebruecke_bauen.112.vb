@@ -1,16 +1,16 @@
 Imports System
 Imports System.Drawing
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI.Drawing
 Imports System.Windows.Forms
 Imports Microsoft.VisualBasic.Compatibility
-Imports CyApplication = Brivelin.CyCore.Application
-Imports CyAECManager = Brivelin.CyAEC.AECManager
+Imports CyApplication = Torvolio.CyCore.Application
+Imports CyAECManager = Torvolio.CaltaRa.AECManager
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

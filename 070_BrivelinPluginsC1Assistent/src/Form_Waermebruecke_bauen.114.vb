@@ -3,17 +3,17 @@ Option Explicit On
 
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyMath.Vector2
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyMath.Vector2
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.PlugIns.PsiTherm.PsiTherm
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

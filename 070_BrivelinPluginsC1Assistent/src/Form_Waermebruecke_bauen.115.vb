@@ -1,10 +1,10 @@
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyCore
-Imports Brivelin.CyAEC
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyCore
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
-Imports AEC = Brivelin.CyAEC
+Imports AEC = Torvolio.CaltaRa
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Public Class Form_Waermebruecke_bauen
@@ -43,7 +43,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Luft = Auswahl_Material_unsichtbar(3).AecMaterial
 
             '1. Neues Polygon mit 4 Eckpunkten erzeugen und zur PolyStruktur adden
-            Dim PolyEstrich As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyEstrich As New Torvolio.CyMath.Geo2D.Poly2
             PolyEstrich.AddPoint(Punkt(5))
             PolyEstrich.AddPoint(Punkt(6))
             PolyEstrich.AddPoint(Punkt(9))
@@ -53,7 +53,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' set per area.
             PTDetail.CreateHeatArea(PolyEstrich, Estrich, False, eMeshDensity.Normal, False)
 
-            Dim PolyBeton As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyBeton As New Torvolio.CyMath.Geo2D.Poly2
             PolyBeton.AddPoint(Punkt(1))
             PolyBeton.AddPoint(Punkt(2))
             PolyBeton.AddPoint(Punkt(8))
@@ -64,7 +64,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_einfuegen(PTDetail, Punkt(1), Punkt(2), Punkt(5))
 
 
-            Dim PolyEstrich2 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyEstrich2 As New Torvolio.CyMath.Geo2D.Poly2
             PolyEstrich2.AddPoint(Punkt(6))
             PolyEstrich2.AddPoint(Punkt(8))
             PolyEstrich2.AddPoint(Punkt(4))
@@ -75,7 +75,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_einfuegen(PTDetail, Punkt(7), Punkt(10), Punkt(9))
 
 
-            Dim PolyStahlbeton As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyStahlbeton As New Torvolio.CyMath.Geo2D.Poly2
             PolyStahlbeton.AddPoint(Punkt(20))
             PolyStahlbeton.AddPoint(Punkt(21))
             PolyStahlbeton.AddPoint(Punkt(22))
@@ -86,7 +86,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             PTDetail.CreateHeatArea(PolyStahlbeton, Rohbeton, False, eMeshDensity.Fine, False)
 
-            Dim PolyPutz As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyPutz As New Torvolio.CyMath.Geo2D.Poly2
             PolyPutz.AddPoint(Punkt(30))
             PolyPutz.AddPoint(Punkt(31))
             PolyPutz.AddPoint(Punkt(32))
@@ -96,7 +96,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             PTDetail.CreateHeatArea(PolyPutz, Putz, False, eMeshDensity.Coarse, False)
 
-            Dim PolyMauerwerk As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyMauerwerk As New Torvolio.CyMath.Geo2D.Poly2
             PolyMauerwerk.AddPoint(Punkt(40))
             PolyMauerwerk.AddPoint(Punkt(41))
             PolyMauerwerk.AddPoint(Punkt(42))
@@ -105,7 +105,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PTDetail.CreateHeatArea(PolyMauerwerk, Mauerwerk, False, eMeshDensity.Fine, False)
 
 
-            Dim PolyFliesen As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyFliesen As New Torvolio.CyMath.Geo2D.Poly2
             PolyFliesen.AddPoint(Punkt(60))
             PolyFliesen.AddPoint(Punkt(61))
             PolyFliesen.AddPoint(Punkt(62))
@@ -116,7 +116,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             PTDetail.CreateHeatArea(PolyFliesen, Klinker, False, eMeshDensity.Coarse, False)
 
-            Dim PolyLuft As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyLuft As New Torvolio.CyMath.Geo2D.Poly2
             PolyLuft.AddPoint(Punkt(80))
             PolyLuft.AddPoint(Punkt(81))
             PolyLuft.AddPoint(Punkt(82))
@@ -125,7 +125,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PTDetail.CreateHeatArea(PolyLuft, Schwimmbadfliesen, False, eMeshDensity.Normal, True)
 
 
-            Dim PolyStahlbeton2 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim PolyStahlbeton2 As New Torvolio.CyMath.Geo2D.Poly2
             PolyStahlbeton2.AddPoint(Punkt(70))
             PolyStahlbeton2.AddPoint(Punkt(71))
             PolyStahlbeton2.AddPoint(Punkt(72))

@@ -1,10 +1,10 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,8 +1,8 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -35,7 +35,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Berechnungsart = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
             'Bauteilabmessungen berechnen
             Detail_109014_Abmessungen()
-            Dim ActiveView As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView
+            Dim ActiveView As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView
             Dim psiElement As IPsiDetailElement = Brivelin.PlugIns.PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(ActiveView, 20)
             ' If no view could be created, the sub returns without a message and the form stays
             ' open.
@@ -185,7 +185,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Closing the form happens only after every element is created and the view is zoomed
             ' and activated. Any failure before that is caught below, and the form stays open.
             psiElement.ZoomAll()
-            Brivelin.CyCore.Application.OnMdiChildActivate(psiElement.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(psiElement.ParentView)
             Me.Close()
         Catch ex As Exception
             ' Every exception is shown to the user with its stack trace; nothing is rethrown.
@@ -203,14 +203,14 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialauswahl_aktivieren(Anzahl_Material)
         'Materialdicke aktivieren
         Materialdicke_aktivieren(Anzahl_Material)
-        AuswahlMaterial(1) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        AuswahlMaterial(2) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
-        AuswahlMaterial(3) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
+        AuswahlMaterial(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        AuswahlMaterial(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
+        AuswahlMaterial(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
         ' Indices 1 and 4 both look up Material_Putz, so both selectors start with the same
         ' material.
-        AuswahlMaterial(4) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        AuswahlMaterial(5) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Decke_YTONG)
-        AuswahlMaterial(6) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_DAA)
+        AuswahlMaterial(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        AuswahlMaterial(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Decke_YTONG)
+        AuswahlMaterial(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_DAA)
         ' The loop reads AuswahlMaterial(1) to AuswahlMaterial(Anzahl_Material). Only indices 1 to
         ' 6 are filled above, so Anzahl_Material must not go beyond 6.
         For Index = 1 To Anzahl_Material

@@ -1,10 +1,10 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -21,7 +21,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' everything below, so this call must come first.
             Detail_109015_Abmessungen()
 
-            Dim View As IView = Brivelin.CyCore.Application.ActiveView
+            Dim View As IView = Torvolio.CyCore.Application.ActiveView
             Dim View_Psi As PsiTherm.IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(View, 20)
             ' Leaving before Close keeps the form open when no psi view could be created.
             If View_Psi Is Nothing Then Exit Sub
@@ -150,7 +150,7 @@ Partial Public Class Form_Waermebruecke_bauen
             View_Psi.ZoomAll()
             ' The psi view is activated before the form closes. Close is reached only when every
             ' step above succeeded.
-            Brivelin.CyCore.Application.OnMdiChildActivate(View_Psi.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(View_Psi.ParentView)
             Close()
         Catch ex As Exception
             ' On any failure the form stays open and shows the message with its stack trace.
@@ -348,7 +348,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' everything below, so this call must come first.
             Detail_116001_Abmessungen()
 
-            Dim View As IView = Brivelin.CyCore.Application.ActiveView
+            Dim View As IView = Torvolio.CyCore.Application.ActiveView
             Dim View_Psi As PsiTherm.IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(View, 20)
             ' Leaving before Close keeps the form open when no psi view could be created.
             If View_Psi Is Nothing Then Exit Sub
@@ -476,7 +476,7 @@ Partial Public Class Form_Waermebruecke_bauen
             View_Psi.ZoomAll()
             ' The psi view is activated before the form closes. Close is reached only when every
             ' step above succeeded.
-            Brivelin.CyCore.Application.OnMdiChildActivate(View_Psi.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(View_Psi.ParentView)
             Close()
         Catch ex As Exception
             ' On any failure, including unparsable thickness text, the form stays open and shows

@@ -1,13 +1,13 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.PrilaZo.Reg_Key_Benutzer
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports CyCore = Brivelin.CyCore
-Imports CyGUI = Brivelin.CyGUI
+Imports Torvolio.PrilaZo.Reg_Key_Benutzer
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports CyCore = Torvolio.CyCore
+Imports CyGUI = Torvolio.CyGUI
 Imports psitherm = Brivelin.PlugIns.PsiTherm
 Imports psitherm_Points = Brivelin.PlugIns.PsiTherm.Points
-Imports CyAEC = Brivelin.CyAEC
+Imports CyAEC = Torvolio.CaltaRa
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,11 +1,11 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyCore
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyCore
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.Plugins.C1Assistent.My.Resources
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -146,7 +146,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Detail_116003_Abmessungen()
 
             '****************************************************'
-            Dim View As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView
+            Dim View As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView
 
             Dim detail As Brivelin.PlugIns.PsiTherm.IPsiDetailElement = PlugIns.PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(View, 20.0)
             ' If no detail could be created, the form stays open and nothing is drawn.
@@ -329,7 +329,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The form closes only after everything has been created. On an exception it stays
             ' open and the message box shows the message and stack trace.
             detail.ZoomAll()
-            Brivelin.CyCore.Application.OnMdiChildActivate(detail.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(detail.ParentView)
             Me.Close()
 
         Catch ex As Exception

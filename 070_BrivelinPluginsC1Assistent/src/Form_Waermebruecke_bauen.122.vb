@@ -2,13 +2,13 @@ Imports System.Math
 Imports Microsoft.VisualBasic.Compatibility
 Imports Brivelin
 
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC
+Imports Torvolio.CaltaRa
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

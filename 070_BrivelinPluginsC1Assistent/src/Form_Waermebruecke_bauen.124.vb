@@ -1,7 +1,7 @@
 Option Explicit On
 Option Strict On
 
-Imports Brivelin.CyMath
+Imports Torvolio.CyMath
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,11 +1,11 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyCore
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -26,7 +26,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' index used here has to be assigned by that routine.
             Call Detail_116013_Abmessungen()
 
-            Dim view As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView()
+            Dim view As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView()
             Dim DetailView As IPsiDetailElement = Brivelin.PlugIns.PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(view, 20.0)
             ' When no view is created, the routine returns without a message and the form stays
             ' open.
@@ -36,21 +36,21 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Each area takes its material from the selector index bound here. The variable name,
             ' not the section heading above an area, tells which selector that area uses. Indices
             ' 0 to 9 of Auswahl_Material must exist.
-            Dim AECMaterial_Putz As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim AECMaterial_Putz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
 
-            Dim AECMaterial_Mauerwerk As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim AECMaterial_Decke_untere_Lage As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim AECMaterial_Decke_obere_Lage As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim AECMaterial_Daemmung As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial()
-            Dim AECMaterial_Daemmung_Fuge As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial()
+            Dim AECMaterial_Mauerwerk As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim AECMaterial_Decke_untere_Lage As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim AECMaterial_Decke_obere_Lage As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim AECMaterial_Daemmung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial()
+            Dim AECMaterial_Daemmung_Fuge As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial()
 
-            Dim AECMaterial_Stahlbeton_Fuge As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim AECMaterial_Stahlbeton_obere_Lage As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
-            Dim AECMaterial_Stahlbeton_untere_Lage As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
-            Dim AECMaterial_Mauerwerk_Multipor_WA As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
-            Dim AECMaterial_Mauerwerk_Multipor_WI As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(9).AecMaterial
-            Dim AECMaterial_Estrich As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
-            Dim AECMaterial_Daemmung_Fuge_transparent As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
+            Dim AECMaterial_Stahlbeton_Fuge As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim AECMaterial_Stahlbeton_obere_Lage As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim AECMaterial_Stahlbeton_untere_Lage As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
+            Dim AECMaterial_Mauerwerk_Multipor_WA As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
+            Dim AECMaterial_Mauerwerk_Multipor_WI As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(9).AecMaterial
+            Dim AECMaterial_Estrich As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim AECMaterial_Daemmung_Fuge_transparent As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
 
             '=== Putz unten ==============================================================================================================
             Dim Putz_1 As New Poly2
@@ -311,7 +311,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Activation and zoom come before Close, so the new drawing is visible and in front
             ' once the form disappears. Close is reached only on success; on an error the form
             ' stays open for another attempt.
-            Call Brivelin.CyCore.Application.OnMdiChildActivate(DetailView.ParentView)
+            Call Torvolio.CyCore.Application.OnMdiChildActivate(DetailView.ParentView)
             Call Close()
         Catch ex As Exception
             ' The stack trace is shown alongside the message. The user sees the full text, and the

@@ -1,10 +1,10 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyMath
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyGUI.Drawing
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
 

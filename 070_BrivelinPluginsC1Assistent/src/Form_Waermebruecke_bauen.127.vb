@@ -4,15 +4,15 @@ Imports System.Resources
 Imports System.Drawing
 
 Imports Brivelin
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyCore
-Imports Brivelin.CyPlugIn
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Geometry
-Imports Brivelin.CyAEC.GraphicObjects
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyCore
+Imports Torvolio.CyPlugIn
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Geometry
+Imports Torvolio.CaltaRa.GraphicObjects
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 
 Imports DevComponents.DotNetBar

@@ -1,14 +1,14 @@
 Imports System.Math
 
 Imports Microsoft.VisualBasic.Compatibility.VB6
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyCore.Application
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyGUI.Convert
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyCore.Application
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyGUI.Convert
 Imports Brivelin.PlugIns.PsiTherm
 
 Partial Public Class Form_Waermebruecke_bauen

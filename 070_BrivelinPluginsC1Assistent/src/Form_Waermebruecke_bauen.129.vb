@@ -1,11 +1,11 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.PlugIns.PsiTherm.BoundaryType
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -1,14 +1,14 @@
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa
 
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 
 Imports Microsoft.VisualBasic.Compatibility.VB6
 

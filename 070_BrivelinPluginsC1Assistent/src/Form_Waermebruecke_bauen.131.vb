@@ -1,16 +1,16 @@
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
 
 Imports System.io
 Imports System.Math
 Imports DevComponents.DotNetBar.TabStrip
-Imports Brivelin.CyGUI.Controls
-Imports Brivelin.CyCore.Commands
+Imports Torvolio.CyGUI.Controls
+Imports Torvolio.CyCore.Commands
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.Controls
 Imports Microsoft.VisualBasic.Compatibility.VB6

@@ -1,26 +1,22 @@
 Imports System.Math
-Imports Brivelin.CyCore.Graphics2D
+Imports Torvolio.CyCore.Graphics2D
 
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyCore
-Imports Brivelin.CyCore.Layer
-Imports Brivelin.CyCore.Text
-Imports Brivelin.CyCore.Document
-Imports Brivelin.CyCore.Measurement
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyCore
+Imports Torvolio.CyCore.Layer
+Imports Torvolio.CyCore.Text
+Imports Torvolio.CyCore.Document
+Imports Torvolio.CyCore.Measurement
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 
 
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' This class constant is found before the imported System.Math.PI and has the same value.
-    ''' </summary>
-    Const PI As Double = 3.141592653589793
 
     Public Enum RBTyp As Long
         Aussenwand_Aussen = 1
@@ -251,7 +247,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim AP As New Vector3(Anfangspunkt.X, Anfangspunkt.Y, 0)
         Dim EP As New Vector3(Endpunkt.X, Endpunkt.Y, 0)
         Dim punkt_d As New Vector3(Punkt3.X, Punkt3.Y, 0)
-        Dim line As New Brivelin.CyMath.Geo3D.Line3(AP, EP)
+        Dim line As New Torvolio.CyMath.Geo3D.Line3(AP, EP)
         line.GetDirection(True)
         ' The sign of the distance tells which side of the line Punkt3 lies on. When it is
         ' negative, the end points are swapped so the bulge always bends towards Punkt3. Its
@@ -290,8 +286,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim EP As New Vector3(Endpunkt.X, Endpunkt.Y, 0)
         Dim punkt_d As New Vector3(Punkt3.X, Punkt3.Y, 0)
         Dim Punkt_D4 As New Vector3(Punkt4.X, Punkt4.Y, 0)
-        Dim line1 As New Brivelin.CyMath.Geo3D.Line3(AP, EP)
-        Dim line2 As New Brivelin.CyMath.Geo3D.Line3(punkt_d, Punkt_D4)
+        Dim line1 As New Torvolio.CyMath.Geo3D.Line3(AP, EP)
+        Dim line2 As New Torvolio.CyMath.Geo3D.Line3(punkt_d, Punkt_D4)
         Dim pr2 As Line2DProperties
         pr2 = TryCast(pr.Clone(), Line2DProperties)
         ' Each edge is passed as a line, so the order of each point pair defines that edge's
@@ -338,7 +334,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim EP As New Vector3(Endpunkt.X, Endpunkt.Y, 0)
         Dim mse_neu As New BMeasure(detail.ParentDocument, True, AP, EP, Abstand, False, MeasureType.Parallel, pr)
         detail.ParentDocument.Insert(mse_neu, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
-        Dim line As New Brivelin.CyMath.Geo3D.Line3(AP, EP)
+        Dim line As New Torvolio.CyMath.Geo3D.Line3(AP, EP)
         Dim laenge As Double = line.Length
         ' line.Angle is turned into degrees for Punkt_Polar. The text itself gets the
         ' unconverted value.

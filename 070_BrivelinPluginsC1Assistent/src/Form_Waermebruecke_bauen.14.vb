@@ -1,7 +1,7 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 Imports WinForms = System.Windows.Forms
 
@@ -26,7 +26,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' the chosen materials. The form closes only when the view was created; otherwise it stays
         ' open and nothing is drawn.
         Dim Auswahl_Berechungsart_Index As Integer
-        Dim Aktive_Ansicht As Brivelin.CyCore.IView
+        Dim Aktive_Ansicht As Torvolio.CyCore.IView
         Dim Psi_Ansicht As Brivelin.PlugIns.PsiTherm.IPsiDetailElement
 
         ' The item data of the selected entry, not its list position, selects the variant below.
@@ -36,14 +36,14 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Must run before any Punkt or Wirkungslaenge access, since every zone, boundary, section
         ' and dimension below reads those arrays.
         Detail_4_Abmessungen()
-        Aktive_Ansicht = Brivelin.CyCore.Application.ActiveView
+        Aktive_Ansicht = Torvolio.CyCore.Application.ActiveView
         Psi_Ansicht = Brivelin.PlugIns.PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(Aktive_Ansicht, 20)
         ' When no view is returned, no zones are created and Close is never reached.
         If Not Psi_Ansicht Is Nothing Then
             'Materialbereiche
-            Dim Bereich As Brivelin.CyMath.Geo2D.Poly2
-            Dim Material_AEC As Brivelin.CyAEC.Materials.IAECMaterial
-            Bereich = New Brivelin.CyMath.Geo2D.Poly2
+            Dim Bereich As Torvolio.CyMath.Geo2D.Poly2
+            Dim Material_AEC As Torvolio.CaltaRa.Materials.IAECMaterial
+            Bereich = New Torvolio.CyMath.Geo2D.Poly2
             ' Neighbouring zones reuse the same corner points, for example Punkt(2)-Punkt(6) here
             ' and in the next zone. Moving one point therefore moves a shared edge, and zones stay
             ' gap-free only if edges are built from identical points.
@@ -53,21 +53,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich.AddPoint(Punkt(5))
             Material_AEC = Auswahl_Material(1).AecMaterial
             Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eMedium, False)
-            Bereich = New Brivelin.CyMath.Geo2D.Poly2
+            Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(2))
             Bereich.AddPoint(Punkt(3))
             Bereich.AddPoint(Punkt(7))
             Bereich.AddPoint(Punkt(6))
             Material_AEC = Auswahl_Material(2).AecMaterial
             Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-            Bereich = New Brivelin.CyMath.Geo2D.Poly2
+            Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(3))
             Bereich.AddPoint(Punkt(4))
             Bereich.AddPoint(Punkt(10))
             Bereich.AddPoint(Punkt(8))
             Material_AEC = Auswahl_Material(3).AecMaterial
             Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-            Bereich = New Brivelin.CyMath.Geo2D.Poly2
+            Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(8))
             Bereich.AddPoint(Punkt(9))
             ' This zone has three corners, so it is a triangle between Punkt(8), Punkt(9) and
@@ -80,28 +80,28 @@ Partial Public Class Form_Waermebruecke_bauen
             ' variant 2 uses Auswahl_Material(8) with False.
             Select Case Auswahl_Berechungsart_Index
                 Case 0 To 1
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(7))
                     Bereich.AddPoint(Punkt(9))
                     Bereich.AddPoint(Punkt(16))
                     Bereich.AddPoint(Punkt(17))
                     Material_AEC = Auswahl_Material(6).AecMaterial
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(10))
                     Bereich.AddPoint(Punkt(11))
                     Bereich.AddPoint(Punkt(15))
                     Bereich.AddPoint(Punkt(14))
                     Material_AEC = Auswahl_Material(6).AecMaterial
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(14))
                     Bereich.AddPoint(Punkt(18))
                     Bereich.AddPoint(Punkt(19))
                     Bereich.AddPoint(Punkt(16))
                     Material_AEC = Auswahl_Material(7).AecMaterial
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(20))
                     Bereich.AddPoint(Punkt(24))
                     Bereich.AddPoint(Punkt(25))
@@ -115,21 +115,21 @@ Partial Public Class Form_Waermebruecke_bauen
                     Material_AEC = Auswahl_Material(0).AecMaterial
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, True, eMeshDensity.eUltra, False)
                 Case 2
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(7))
                     Bereich.AddPoint(Punkt(9))
                     Bereich.AddPoint(Punkt(16))
                     Bereich.AddPoint(Punkt(17))
                     Material_AEC = Auswahl_Material(6).AecMaterial
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(10))
                     Bereich.AddPoint(Punkt(11))
                     Bereich.AddPoint(Punkt(15))
                     Bereich.AddPoint(Punkt(14))
                     Material_AEC = Auswahl_Material(6).AecMaterial
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(14))
                     Bereich.AddPoint(Punkt(18))
                     Bereich.AddPoint(Punkt(19))
@@ -137,7 +137,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Material_AEC = Auswahl_Material(7).AecMaterial
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
 
-                    Bereich = New Brivelin.CyMath.Geo2D.Poly2
+                    Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(21))
                     Bereich.AddPoint(Punkt(20))
                     Bereich.AddPoint(Punkt(24))
@@ -150,21 +150,21 @@ Partial Public Class Form_Waermebruecke_bauen
                     Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eUltra, False)
 
             End Select
-            Bereich = New Brivelin.CyMath.Geo2D.Poly2
+            Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(26))
             Bereich.AddPoint(Punkt(27))
             Bereich.AddPoint(Punkt(29))
             Bereich.AddPoint(Punkt(28))
             Material_AEC = Auswahl_Material(5).AecMaterial
             Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eMedium, False)
-            Bereich = New Brivelin.CyMath.Geo2D.Poly2
+            Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(28))
             Bereich.AddPoint(Punkt(5))
             Bereich.AddPoint(Punkt(17))
             Bereich.AddPoint(Punkt(30))
             Material_AEC = Auswahl_Material(5).AecMaterial
             Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
-            Bereich = New Brivelin.CyMath.Geo2D.Poly2
+            Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(27))
             Bereich.AddPoint(Punkt(29))
             Bereich.AddPoint(Punkt(30))
@@ -174,30 +174,30 @@ Partial Public Class Form_Waermebruecke_bauen
             'Randbedingungen
             Select Case Auswahl_Berechungsart_Index
                 Case 0
-                    Dim Konturpunkt As Brivelin.CyMath.Geo2D.Poly2
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Dim Konturpunkt As Torvolio.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(4))
                     Konturpunkt.AddPoint(Punkt(21))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eAdiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(21))
                     Konturpunkt.AddPoint(Punkt(11))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTerrain, Konturpunkt, RB_Erdreich_2_Farbe, RB_Erdreich_2_Text, RB_Erdreich_2_Psi_Temp, RB_Erdreich_2_Psi_Rs, RB_Erdreich_2_f_Temp, RB_Erdreich_2_f_Rs)
 
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(1))
                     Konturpunkt.AddPoint(Punkt(26))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(26))
                     Konturpunkt.AddPoint(Punkt(31))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     ' The terrain edge follows the polyline 11-15-18-19, so the point order must
                     ' trace the ground contour without jumping.
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(11))
                     Konturpunkt.AddPoint(Punkt(15))
                     Konturpunkt.AddPoint(Punkt(18))
@@ -211,26 +211,26 @@ Partial Public Class Form_Waermebruecke_bauen
                     Psi_Ansicht.CreateUValueSection(Punkt(34), Punkt(35), "U3", Wirkungslaenge(3), 0.6)  'U-Wert Breite kleiner Materialschicht
 
                 Case 2
-                    Dim Konturpunkt As Brivelin.CyMath.Geo2D.Poly2
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Dim Konturpunkt As Torvolio.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(4))
                     Konturpunkt.AddPoint(Punkt(21))
                     Konturpunkt.AddPoint(Punkt(20))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eAdiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(1))
                     Konturpunkt.AddPoint(Punkt(26))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(26))
                     Konturpunkt.AddPoint(Punkt(31))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     ' In variant 2 the terrain boundary shrinks to the single edge
                     ' Punkt(24)-Punkt(25), and the adiabatic edge above takes in Punkt(20).
-                    Konturpunkt = New Brivelin.CyMath.Geo2D.Poly2
+                    Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(24))
                     Konturpunkt.AddPoint(Punkt(25))
                     Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTerrain, Konturpunkt, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
@@ -264,7 +264,7 @@ Partial Public Class Form_Waermebruecke_bauen
             'Texte
             Text_einfuegen(Psi_Ansicht, Punkt(43), My.Resources.Text_Beheizt)
             ' Punkt(100) is read here, so the Punkt array must reach at least index 100.
-            Text_einfuegen(Psi_Ansicht, Punkt(100), My.Resources.Name_Auswahl_4, Brivelin.CyGUI.Drawing.HAlignment.eLeft)
+            Text_einfuegen(Psi_Ansicht, Punkt(100), My.Resources.Name_Auswahl_4, Torvolio.CyGUI.Drawing.HAlignment.eLeft)
             'Dämmzeichen
             Daemmung_einfuegen(Psi_Ansicht, Punkt(26), Punkt(28), Punkt(27))
             Daemmung_einfuegen(Psi_Ansicht, Punkt(5), Punkt(17), Punkt(28))
@@ -272,7 +272,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_einfuegen(Psi_Ansicht, Punkt(18), Punkt(19), Punkt(14))
 
             Psi_Ansicht.ZoomAll() 'Gesamte Zeichnung anzeigen   
-            Brivelin.CyCore.Application.OnMdiChildActivate(Psi_Ansicht.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(Psi_Ansicht.ParentView)
             Close() 'ganze Form entladen und freigeben
         End If
     End Sub
@@ -285,7 +285,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Anzahl_Materialien As Integer
         ' Declared with upper bound 10, so indices 0 to 10 exist. Only 1 to 7 are filled, and
         ' Anzahl_Materialien must not exceed 10.
-        Dim Material_AEC(10) As Brivelin.CyAEC.Materials.IAECMaterial
+        Dim Material_AEC(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Berechungsart_Setzen(0, False, False, False, True, True, False)
         ' This count drives both the enabled selectors and the loop below. Changing it requires
@@ -294,15 +294,15 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialauswahl_aktivieren(Anzahl_Materialien)
         Materialdicke_aktivieren(Anzahl_Materialien)
 
-        Material_AEC(1) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material_AEC(2) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_1)
+        Material_AEC(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material_AEC(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_1)
         ' Slots 1 and 3 both start from Material_Putz. Only their thickness presets differ (0.01
         ' and 0.015).
-        Material_AEC(3) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material_AEC(4) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
-        Material_AEC(5) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Material_AEC(6) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
-        Material_AEC(7) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Erdreich)
+        Material_AEC(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material_AEC(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
+        Material_AEC(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Material_AEC(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
+        Material_AEC(7) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Erdreich)
 
         ' Auswahl_Material must hold an element at every index from 1 to Anzahl_Materialien before
         ' this loop runs.

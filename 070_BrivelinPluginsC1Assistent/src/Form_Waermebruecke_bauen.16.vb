@@ -1,9 +1,9 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
 Imports Microsoft.VisualBasic.Compatibility
 

@@ -1,4 +1,4 @@
-Imports Brivelin.CyMath
+Imports Torvolio.CyMath
 Imports System.Math
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -1,6 +1,6 @@
 Imports Microsoft.VisualBasic.Compatibility.VB6
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -259,7 +259,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Text_einfuegen(PsiThermDetail, Punkt(44), My.Resources.Text_Beheizt)
 
             'Name Detailschnitt
-            Text_einfuegen(PsiThermDetail, Punkt(100), My.Resources.Name_Auswahl_11, Brivelin.CyGUI.Drawing.HAlignment.Right)
+            Text_einfuegen(PsiThermDetail, Punkt(100), My.Resources.Name_Auswahl_11, Torvolio.CyGUI.Drawing.HAlignment.Right)
 
             'Wärmedämmung setzen
             Daemmung_einfuegen(PsiThermDetail, Punkt(25), Punkt(27), Punkt(26))

@@ -4,12 +4,12 @@ Imports System.Drawing
 Imports Microsoft.VisualBasic.Compatibility
 Imports Microsoft.VisualBasic
 
-Imports C1 = Brivelin.CyCore
-Imports CyMath = Brivelin.CyMath
+Imports C1 = Torvolio.CyCore
+Imports CyMath = Torvolio.CyMath
 Imports Psi = Brivelin.PlugIns.PsiTherm
-Imports Aec = Brivelin.CyAEC
+Imports Aec = Torvolio.CaltaRa
 Imports Brivelin.Plugins.C1Assistent.My.Resources
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyGUI.Drawing
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,9 +1,9 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo3D
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore
-Imports Brivelin.CyAEC
-Imports Brivelin.CyGui
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo3D
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyGUI
 Imports Brivelin.PlugIns
 Imports Brivelin.PlugIns.PsiTherm
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6

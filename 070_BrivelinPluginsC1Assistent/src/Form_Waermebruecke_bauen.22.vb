@@ -1,12 +1,12 @@
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.Plugins.C1Assistent.My.Resources
-Imports Brivelin.CyAEC
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.PrilaZo
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.PrilaZo
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -1,13 +1,13 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore
-Imports Brivelin.CyAEC
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CaltaRa
 Imports Brivelin.CyImaging
 Imports Brivelin.CyImaging.Geometry
-Imports Brivelin.CyGUI.Frames
-Imports Brivelin.CyGUI.Design
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.PrilaZo
+Imports Torvolio.CyGUI.Frames
+Imports Torvolio.CyGUI.Design
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.PrilaZo
 Imports Brivelin.ModLib
 Imports Brivelin.ModLib.ModFunctions
 Imports Brivelin.PlugIns.CyParam
@@ -33,16 +33,16 @@ Partial Public Class Form_Waermebruecke_bauen
                         view0, 20d)
         If bau Is Nothing = False Then
 
-            Dim s As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s As New Torvolio.CyMath.Geo2D.Poly2
 
             s.AddPoint(Punkt(1))
             s.AddPoint(Punkt(2))
             s.AddPoint(Punkt(6))
             s.AddPoint(Punkt(5))
-            Dim hmaterial As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim hmaterial As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             bau.CreateHeatArea(s, hmaterial, False, 0, False)
 
-            Dim s2 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s2 As New Torvolio.CyMath.Geo2D.Poly2
 
             s2.AddPoint(Punkt(2))
             s2.AddPoint(Punkt(3))
@@ -50,28 +50,28 @@ Partial Public Class Form_Waermebruecke_bauen
             s2.AddPoint(Punkt(9))
             s2.AddPoint(Punkt(8))
             s2.AddPoint(Punkt(6))
-            Dim hmaterial2 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim hmaterial2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
             bau.CreateHeatArea(s2, hmaterial2, False, 2, False)
 
-            Dim s3 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s3 As New Torvolio.CyMath.Geo2D.Poly2
 
             s3.AddPoint(Punkt(12))
             s3.AddPoint(Punkt(14))
             s3.AddPoint(Punkt(16))
             s3.AddPoint(Punkt(15))
-            Dim hmaterial3 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim hmaterial3 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
             bau.CreateHeatArea(s3, hmaterial3, False, 0, False)
 
-            Dim s4 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s4 As New Torvolio.CyMath.Geo2D.Poly2
 
             s4.AddPoint(Punkt(15))
             s4.AddPoint(Punkt(16))
             s4.AddPoint(Punkt(18))
             s4.AddPoint(Punkt(17))
-            Dim hmaterial4 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
+            Dim hmaterial4 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
             bau.CreateHeatArea(s4, hmaterial4, False, 1, True)
 
-            Dim s5 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s5 As New Torvolio.CyMath.Geo2D.Poly2
 
             s5.AddPoint(Punkt(7))
             s5.AddPoint(Punkt(10))
@@ -79,55 +79,55 @@ Partial Public Class Form_Waermebruecke_bauen
             s5.AddPoint(Punkt(13))
             s5.AddPoint(Punkt(11))
             s5.AddPoint(Punkt(9))
-            Dim hmaterial5 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim hmaterial5 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
             bau.CreateHeatArea(s5, hmaterial5, False, 1, False)
 
-            Dim s6 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s6 As New Torvolio.CyMath.Geo2D.Poly2
 
             s6.AddPoint(Punkt(10))
             s6.AddPoint(Punkt(3))
             s6.AddPoint(Punkt(22))
             s6.AddPoint(Punkt(23))
-            Dim hmaterial6 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim hmaterial6 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
             bau.CreateHeatArea(s6, hmaterial6, False, 2, False)
 
-            Dim s7 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s7 As New Torvolio.CyMath.Geo2D.Poly2
 
             s7.AddPoint(Punkt(24))
             s7.AddPoint(Punkt(25))
             s7.AddPoint(Punkt(27))
             s7.AddPoint(Punkt(26))
-            Dim hmaterial7 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim hmaterial7 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             bau.CreateHeatArea(s7, hmaterial7, False, 0, False)
 
-            Dim s8 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s8 As New Torvolio.CyMath.Geo2D.Poly2
 
             s8.AddPoint(Punkt(14))
             s8.AddPoint(Punkt(23))
             s8.AddPoint(Punkt(28))
             s8.AddPoint(Punkt(26))
-            Dim hmaterial8 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim hmaterial8 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             bau.CreateHeatArea(s8, hmaterial8, False, 1, False)
 
-            Dim s9 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s9 As New Torvolio.CyMath.Geo2D.Poly2
 
             s9.AddPoint(Punkt(25))
             s9.AddPoint(Punkt(27))
             s9.AddPoint(Punkt(28))
             s9.AddPoint(Punkt(29))
-            Dim hmaterial9 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim hmaterial9 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
             bau.CreateHeatArea(s9, hmaterial9, False, 1, False)
 
-            Dim s10 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s10 As New Torvolio.CyMath.Geo2D.Poly2
 
             s10.AddPoint(Punkt(20))
             s10.AddPoint(Punkt(21))
             s10.AddPoint(Punkt(8))
             s10.AddPoint(Punkt(19))
-            Dim hmaterial10 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim hmaterial10 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
             bau.CreateHeatArea(s10, hmaterial10, True, 3, False)
 
-            Dim b0 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim b0 As New Torvolio.CyMath.Geo2D.Poly2
 
             b0.AddPoint(Punkt(17))
             b0.AddPoint(Punkt(13))
@@ -137,28 +137,28 @@ Partial Public Class Form_Waermebruecke_bauen
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 
-            Dim b1 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim b1 As New Torvolio.CyMath.Geo2D.Poly2
 
             b1.AddPoint(Punkt(18))
             b1.AddPoint(Punkt(24))
             bau.CreateHeatBoundary(BoundaryType.Insulated, b1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
-            Dim b2 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim b2 As New Torvolio.CyMath.Geo2D.Poly2
 
             b2.AddPoint(Punkt(24))
             b2.AddPoint(Punkt(29))
             bau.CreateHeatBoundary(BoundaryType.Insulated, b2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
-            Dim b3 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim b3 As New Torvolio.CyMath.Geo2D.Poly2
 
             b3.AddPoint(Punkt(1))
             b3.AddPoint(Punkt(22))
             bau.CreateHeatBoundary(BoundaryType.Insulated, b3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
-            Dim b4 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim b4 As New Torvolio.CyMath.Geo2D.Poly2
 
             b4.AddPoint(Punkt(1))
             b4.AddPoint(Punkt(5))
@@ -196,7 +196,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Zooming comes after all elements are added, so the extents cover the whole detail.
             bau.ZoomAll()
-            Brivelin.CyCore.Application.OnMdiChildActivate(bau.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(bau.ParentView)
 
             ' The form closes only after a successful build.
             Me.Close()
@@ -209,7 +209,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         Dim i As Integer
         ' Index 0 is unused. The array allows up to 10 fields, so i must not exceed 10.
-        Dim Material_Standard(10) As Brivelin.CyAEC.Materials.IAECMaterial
+        Dim Material_Standard(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Call Berechungsart_Setzen(1, False, False, False, _
             False, False, False)
@@ -224,12 +224,12 @@ Partial Public Class Form_Waermebruecke_bauen
         Call Materialdicke_aktivieren(i)
 
         'Standardmaterialen definieren
-        Material_Standard(1) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material_Standard(2) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_1)
-        Material_Standard(3) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material_Standard(4) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
-        Material_Standard(5) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Fensterbank)
-        Material_Standard(6) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Material_Standard(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material_Standard(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_1)
+        Material_Standard(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material_Standard(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
+        Material_Standard(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Fensterbank)
+        Material_Standard(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
 
         'Standardmaterialfelder einrichten
         For j = 1 To i
@@ -375,7 +375,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' If no view is created, nothing is drawn and the form stays open.
         If bau Is Nothing = False Then
 
-            Dim s As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s As New Torvolio.CyMath.Geo2D.Poly2
 
             s.AddPoint(Punkt(1))
             s.AddPoint(Punkt(2))
@@ -386,55 +386,55 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The material slots follow Detail_40_Setzen: 1 and 3 plaster, 2 masonry, 4 window, 5
             ' sill, 6 insulation. Reordering the defaults there changes which area gets which
             ' material here.
-            Dim hmaterial As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim hmaterial As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
             bau.CreateHeatArea(s, hmaterial, False, 0, False)
 
-            Dim s2 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s2 As New Torvolio.CyMath.Geo2D.Poly2
 
             s2.AddPoint(Punkt(2))
             s2.AddPoint(Punkt(3))
             s2.AddPoint(Punkt(7))
             s2.AddPoint(Punkt(6))
-            Dim hmaterial2 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim hmaterial2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             bau.CreateHeatArea(s2, hmaterial2, False, 2, False)
 
-            Dim s3 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s3 As New Torvolio.CyMath.Geo2D.Poly2
 
             s3.AddPoint(Punkt(3))
             s3.AddPoint(Punkt(4))
             s3.AddPoint(Punkt(8))
             s3.AddPoint(Punkt(7))
-            Dim hmaterial3 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim hmaterial3 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
             bau.CreateHeatArea(s3, hmaterial3, False, 0, False)
 
-            Dim s4 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s4 As New Torvolio.CyMath.Geo2D.Poly2
 
             s4.AddPoint(Punkt(9))
             s4.AddPoint(Punkt(10))
             s4.AddPoint(Punkt(16))
             s4.AddPoint(Punkt(15))
-            Dim hmaterial4 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim hmaterial4 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
             bau.CreateHeatArea(s4, hmaterial4, False, 0, False)
 
-            Dim s5 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s5 As New Torvolio.CyMath.Geo2D.Poly2
 
             s5.AddPoint(Punkt(11))
             s5.AddPoint(Punkt(12))
             s5.AddPoint(Punkt(13))
             s5.AddPoint(Punkt(14))
-            Dim hmaterial5 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim hmaterial5 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
             bau.CreateHeatArea(s5, hmaterial5, False, 0, False)
 
-            Dim s6 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim s6 As New Torvolio.CyMath.Geo2D.Poly2
 
             s6.AddPoint(Punkt(15))
             s6.AddPoint(Punkt(16))
             s6.AddPoint(Punkt(18))
             s6.AddPoint(Punkt(17))
-            Dim hmaterial6 As Brivelin.CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim hmaterial6 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             bau.CreateHeatArea(s6, hmaterial6, False, 1, True)
 
-            Dim b0 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim b0 As New Torvolio.CyMath.Geo2D.Poly2
 
             ' This is the outer edge: down the window strip, across the top of the outer layers,
             ' then down the outer wall face.
@@ -445,7 +445,7 @@ Partial Public Class Form_Waermebruecke_bauen
             bau.CreateHeatBoundary(BoundaryType.AirConductive, b0, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
-            Dim b1 As New Brivelin.CyMath.Geo2D.Poly2
+            Dim b1 As New Torvolio.CyMath.Geo2D.Poly2
 
             ' This is the inner edge: down the window strip, around the sill overhang, then down
             ' the inner wall face. The top and bottom cut edges get no boundary.
@@ -484,7 +484,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_einfuegen(bau, Punkt(10), Punkt(9), Punkt(15))
 
             bau.ZoomAll()
-            Brivelin.CyCore.Application.OnMdiChildActivate(bau.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(bau.ParentView)
 
             Me.Close()
 
@@ -498,7 +498,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_41_Setzen()
 
         Dim i As Integer
-        Dim Material_Standard(10) As Brivelin.CyAEC.Materials.IAECMaterial
+        Dim Material_Standard(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Call Berechungsart_Setzen(1, False, False, False, _
             False, False, False)
@@ -513,13 +513,13 @@ Partial Public Class Form_Waermebruecke_bauen
         Call Materialdicke_aktivieren(i)
 
         'Standardmaterialen definieren
-        Material_Standard(1) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material_Standard(2) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_2)
-        Material_Standard(3) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Material_Standard(4) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material_Standard(5) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
-        Material_Standard(6) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Fensterbank)
-        Material_Standard(7) = Brivelin.CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Material_Standard(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material_Standard(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_2)
+        Material_Standard(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Material_Standard(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material_Standard(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
+        Material_Standard(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Fensterbank)
+        Material_Standard(7) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
 
         'Standardmaterialfelder einrichten
         For j = 1 To i

@@ -1,9 +1,9 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Public Class Form_Waermebruecke_bauen

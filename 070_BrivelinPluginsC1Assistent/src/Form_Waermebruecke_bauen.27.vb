@@ -1,9 +1,9 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.PrilaZo
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.PrilaZo
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6.Support
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -2,14 +2,14 @@ Imports System.Windows.Forms
 Imports System.Drawing
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
 
 
 Partial Public Class Form_Waermebruecke_bauen

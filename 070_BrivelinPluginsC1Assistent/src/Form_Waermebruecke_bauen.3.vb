@@ -4,9 +4,9 @@ Imports System.Math
 
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
-Imports Brivelin.CyGUI
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
+Imports Torvolio.CyGUI
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
 Imports Brivelin.PsiTherm
 
 
@@ -15,7 +15,7 @@ Imports DevComponents.Editors
 Imports DevComponents.AdvTree
 Imports DevComponents.Tree
 
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,8 +1,8 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 

@@ -1,8 +1,8 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns
 Imports Brivelin.PlugIns.PsiTherm
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
@@ -45,71 +45,71 @@ Partial Public Class Form_Waermebruecke_bauen
         ReDim Wirkungslaenge(2)
 
         'Koordinaten Punkte festlegen
-        Punkt(1) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
-        Punkt(2) = New Brivelin.CyMath.Vector2(0, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
+        Punkt(1) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
+        Punkt(2) = New Torvolio.CyMath.Vector2(0, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
         ' Punkt(3) and Punkt(8) are the same coordinate, so the 0.02 m strip and the slab meet at
         ' this corner.
-        Punkt(3) = New Brivelin.CyMath.Vector2(0, 0 + h_d)
-        Punkt(4) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d)
+        Punkt(3) = New Torvolio.CyMath.Vector2(0, 0 + h_d)
+        Punkt(4) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d)
 
-        Punkt(5) = New Brivelin.CyMath.Vector2(0, 0)
-        Punkt(6) = New Brivelin.CyMath.Vector2(Breite, 0)
-        Punkt(7) = New Brivelin.CyMath.Vector2(Breite, 0 + h_d)
-        Punkt(8) = New Brivelin.CyMath.Vector2(0, 0 + h_d)
+        Punkt(5) = New Torvolio.CyMath.Vector2(0, 0)
+        Punkt(6) = New Torvolio.CyMath.Vector2(Breite, 0)
+        Punkt(7) = New Torvolio.CyMath.Vector2(Breite, 0 + h_d)
+        Punkt(8) = New Torvolio.CyMath.Vector2(0, 0 + h_d)
 
-        Punkt(9) = New Brivelin.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d - CSng(Dicke_Material_4.Text))
-        Punkt(10) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text))
-        Punkt(11) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d)
-        Punkt(12) = New Brivelin.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d)
+        Punkt(9) = New Torvolio.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d - CSng(Dicke_Material_4.Text))
+        Punkt(10) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text))
+        Punkt(11) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d)
+        Punkt(12) = New Torvolio.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d)
 
-        Punkt(13) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text))
-        Punkt(14) = New Brivelin.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d - CSng(Dicke_Material_4.Text))
-        Punkt(15) = New Brivelin.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d)
-        Punkt(16) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d)
+        Punkt(13) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text))
+        Punkt(14) = New Torvolio.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d - CSng(Dicke_Material_4.Text))
+        Punkt(15) = New Torvolio.CyMath.Vector2(0 - Override - Override_Belag, 0 + h_d)
+        Punkt(16) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d)
 
-        Punkt(17) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d)
+        Punkt(17) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d)
         ' Layer 5 reaches 0.03 past x = 0 onto the top of the slab. Punkt(18) is where the upper
         ' boundary passes from this layer to the slab surface.
-        Punkt(18) = New Brivelin.CyMath.Vector2(0 + Dicke_Daemmung, 0 + h_d)
-        Punkt(19) = New Brivelin.CyMath.Vector2(0 + Dicke_Daemmung, 0 + h_d + CSng(Dicke_Material_5.Text))
-        Punkt(20) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d + CSng(Dicke_Material_5.Text))
+        Punkt(18) = New Torvolio.CyMath.Vector2(0 + Dicke_Daemmung, 0 + h_d)
+        Punkt(19) = New Torvolio.CyMath.Vector2(0 + Dicke_Daemmung, 0 + h_d + CSng(Dicke_Material_5.Text))
+        Punkt(20) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d + CSng(Dicke_Material_5.Text))
 
-        Punkt(21) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
-        Punkt(22) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
-        Punkt(23) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text))
-        Punkt(24) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text))
+        Punkt(21) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
+        Punkt(22) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
+        Punkt(23) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text))
+        Punkt(24) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text))
 
-        Punkt(25) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
-        Punkt(26) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
-        Punkt(27) = New Brivelin.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
-        Punkt(28) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
+        Punkt(25) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
+        Punkt(26) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
+        Punkt(27) = New Torvolio.CyMath.Vector2(0 - Override, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
+        Punkt(28) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text))
 
-        Punkt(29) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text) - CSng(Dicke_Material_1.Text))
+        Punkt(29) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text) - CSng(Dicke_Material_1.Text))
         ' Material 1 forms an L. It runs d1 below layers 2 to 4 from -Breite to x = d1, then rises
         ' at x = 0..d1 up to y = 0, under the slab edge. With the defaults its bottom edge lies at
         ' 0.07-0.365-0.01 = -0.305.
-        Punkt(30) = New Brivelin.CyMath.Vector2(0 + CSng(Dicke_Material_1.Text), 0 + h_d - CSng(Dicke_Material_1.Text) - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
-        Punkt(31) = New Brivelin.CyMath.Vector2(0 + CSng(Dicke_Material_1.Text), 0)
-        Punkt(32) = New Brivelin.CyMath.Vector2(0, 0)
-        Punkt(33) = New Brivelin.CyMath.Vector2(0, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
-        Punkt(34) = New Brivelin.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
+        Punkt(30) = New Torvolio.CyMath.Vector2(0 + CSng(Dicke_Material_1.Text), 0 + h_d - CSng(Dicke_Material_1.Text) - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
+        Punkt(31) = New Torvolio.CyMath.Vector2(0 + CSng(Dicke_Material_1.Text), 0)
+        Punkt(32) = New Torvolio.CyMath.Vector2(0, 0)
+        Punkt(33) = New Torvolio.CyMath.Vector2(0, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
+        Punkt(34) = New Torvolio.CyMath.Vector2(0 - Breite, 0 + h_d - CSng(Dicke_Material_4.Text) - CSng(Dicke_Material_3.Text) - CSng(Dicke_Material_2.Text))
 
         'Punkte für Texte festlegen
-        Punkt(90) = New Brivelin.CyMath.Vector2(Punkt(30).x - 0.1, Punkt(30).y - 0.2)
+        Punkt(90) = New Torvolio.CyMath.Vector2(Punkt(30).x - 0.1, Punkt(30).y - 0.2)
 
         'Punkte für MaßKette festlegen
         'Punkt(90)&Punkt(91) wird für Titel benutzt
-        Punkt(92) = New Brivelin.CyMath.Vector2(Breite, Punkt(19).y)          'Masskette 1-Untersicht unter Beplankung
+        Punkt(92) = New Torvolio.CyMath.Vector2(Breite, Punkt(19).y)          'Masskette 1-Untersicht unter Beplankung
         ' Chain 1 spans 0 to Breite and chain 2 spans -Breite to 0. Both run along the top of
         ' layer 5, and both are drawn with an offset of -0.2.
-        Punkt(93) = New Brivelin.CyMath.Vector2(0, Punkt(19).y)           'Masskette 1-Untersicht unter Beplankung
-        Punkt(94) = New Brivelin.CyMath.Vector2(0, Punkt(19).y)           'Masskette 2-Untersicht unterhalb Betonrippe
-        Punkt(95) = New Brivelin.CyMath.Vector2(0 - Breite, Punkt(19).y)        'Masskette 2-Untersicht unterhalb Betonrippe
-        Punkt(96) = New Brivelin.CyMath.Vector2(0 + Breite / 2, 0)        'U-Wert 1 unterhalb Betondecke 1
-        Punkt(97) = New Brivelin.CyMath.Vector2(0 + Breite / 2, 0 + h_d)        'U-Wert 1 unterhalb Betondecke 2
-        Punkt(98) = New Brivelin.CyMath.Vector2(0 - Breite / 2, Punkt(30).y)        'U-Wert 2  Dämmung oberhalb Fußboden/Estrich 1
-        Punkt(99) = New Brivelin.CyMath.Vector2(0 - Breite / 2, Punkt(19).y)        'U-Wert 2 unterhalb Dämmung
-        Punkt(100) = New Brivelin.CyMath.Vector2(0, Punkt(19).y + 0.3)
+        Punkt(93) = New Torvolio.CyMath.Vector2(0, Punkt(19).y)           'Masskette 1-Untersicht unter Beplankung
+        Punkt(94) = New Torvolio.CyMath.Vector2(0, Punkt(19).y)           'Masskette 2-Untersicht unterhalb Betonrippe
+        Punkt(95) = New Torvolio.CyMath.Vector2(0 - Breite, Punkt(19).y)        'Masskette 2-Untersicht unterhalb Betonrippe
+        Punkt(96) = New Torvolio.CyMath.Vector2(0 + Breite / 2, 0)        'U-Wert 1 unterhalb Betondecke 1
+        Punkt(97) = New Torvolio.CyMath.Vector2(0 + Breite / 2, 0 + h_d)        'U-Wert 1 unterhalb Betondecke 2
+        Punkt(98) = New Torvolio.CyMath.Vector2(0 - Breite / 2, Punkt(30).y)        'U-Wert 2  Dämmung oberhalb Fußboden/Estrich 1
+        Punkt(99) = New Torvolio.CyMath.Vector2(0 - Breite / 2, Punkt(19).y)        'U-Wert 2 unterhalb Dämmung
+        Punkt(100) = New Torvolio.CyMath.Vector2(0, Punkt(19).y + 0.3)
 
         'Wirkungslaengen der U-Wert Messungen festlegen
         Wirkungslaenge(1) = Breite '1m unter undichter Calc reichen aus!
@@ -128,7 +128,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Call Detail_55_Abmessungen()
 
         'Berechnungsart   ---------------------------------------------------------------------------------------------------
-        Dim CView As IView = Brivelin.CyCore.Application.ActiveView
+        Dim CView As IView = Torvolio.CyCore.Application.ActiveView
         ' The view is created only after Detail_55_Abmessungen has run, so a bad thickness throws
         ' before any simulation view exists.
         Dim thermView As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(CView, 20)
@@ -281,7 +281,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         'Name einfügen 
         'Auswahlname einfügen:
-        Call Text_einfuegen(thermView, Punkt(100), My.Resources.Name_Auswahl_55, Brivelin.CyGUI.Drawing.HAlignment.Center)
+        Call Text_einfuegen(thermView, Punkt(100), My.Resources.Name_Auswahl_55, Torvolio.CyGUI.Drawing.HAlignment.Center)
 
         'Dämmung Einfügen
         Call Daemmung_einfuegen(thermView, Punkt(13), Punkt(14), Punkt(16), Punkt(15))
@@ -292,7 +292,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Call Daemmung_einfuegen(thermView, Punkt(25), Punkt(26), Punkt(28), Punkt(27))
 
         thermView.ZoomAll()
-        Brivelin.CyCore.Application.OnMdiChildActivate(thermView.ParentView)
+        Torvolio.CyCore.Application.OnMdiChildActivate(thermView.ParentView)
         ' The form is closed last, after the view is zoomed and activated.
         Me.Close()
 

@@ -1,8 +1,8 @@
 Option Explicit On
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyMath
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyMath
 Imports Brivelin.PsiTherm
-Imports Brivelin.CyAEC
+Imports Torvolio.CaltaRa
 Imports System.Resources
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -1,15 +1,15 @@
 Option Explicit On
 
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.PrilaZo
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.PrilaZo
 Imports Brivelin.PlugIns
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 Imports System.Math
 Imports Microsoft.VisualBasic.Compatibility
 
@@ -187,7 +187,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Text_einfuegen(psiDetailElement, Punkt(54), My.Resources.Text_Beheizt)
             Call Text_einfuegen(psiDetailElement, Punkt(55), My.Resources.Text_Beheizt)
 
-            Call Text_einfuegen(psiDetailElement, Punkt(100), My.Resources.Name_Auswahl_60, Brivelin.CyGUI.Drawing.HAlignment.Center)
+            Call Text_einfuegen(psiDetailElement, Punkt(100), My.Resources.Name_Auswahl_60, Torvolio.CyGUI.Drawing.HAlignment.Center)
 
             ' Each triple is three corners of an area built above with Auswahl_Material(5):
             ' area19, area01, area02 and area31. Moving those areas' points without these calls

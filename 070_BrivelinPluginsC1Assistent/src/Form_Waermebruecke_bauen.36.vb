@@ -1,6 +1,6 @@
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Class Form_Waermebruecke_bauen

@@ -1,12 +1,12 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Database
-Imports Brivelin.CyAEC.Components
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyPlugin
-Imports Brivelin.CyGUI
-Imports Brivelin.PrilaZo
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Database
+Imports Torvolio.CaltaRa.Components
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyPlugIn
+Imports Torvolio.CyGUI
+Imports Torvolio.PrilaZo
 
 Imports Brivelin.PlugIns.PsiTherm
 Imports Microsoft.VisualBasic.Compatibility.VB6

@@ -1,10 +1,10 @@
 Imports Microsoft.VisualBasic.Compatibility.VB6
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -74,131 +74,131 @@ Partial Public Class Form_Waermebruecke_bauen
         If Not view Is Nothing Then
 
             ' Material --> Multischicht-Bauteil
-            Dim a_Area As New Brivelin.CyMath.Geo2D.Poly2
+            Dim a_Area As New Torvolio.CyMath.Geo2D.Poly2
             ' Each area is listed lower-left corner first, then counter-clockwise. Material 4
             ' fills the inner wall column above and below the slab band, plus a strip of thickness
             ' 4 under that band reaching to the right edge.
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(8)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(8)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(8)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(8)))
             Dim origin_material As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             view.CreateHeatArea(a_Area, origin_material)
 
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(1)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(1)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(4)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(1)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(1)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(4)))
             Dim origin_material1 As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             view.CreateHeatArea(a_Area, origin_material1)
 
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(3)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(3)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(4)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(3)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(3)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(4)))
             Dim origin_material10 As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             view.CreateHeatArea(a_Area, origin_material10)
 
             'Estrich
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(8)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(8)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(8)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(8)))
             Dim origin_material11 As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
             ' The two full material-5 wall parts are meshed at Low_Density, while the material-5
             ' block inside the slab band uses Default_Intern.
             view.CreateHeatArea(a_Area, origin_material11, , eMeshDensity.Low_Density)
 
 
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(1)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(1)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(5), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(1)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(1)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
             Dim origin_material2 As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
             view.CreateHeatArea(a_Area, origin_material2, , eMeshDensity.Low_Density)
 
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(3), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(5)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(5)))
             Dim origin_material3 As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
             view.CreateHeatArea(a_Area, origin_material3, , eMeshDensity.Default_Intern)
 
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(1)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(2), Y_Punkt(8)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(1)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(8)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
             ' Material 6 spans the whole height at the outer face, including the slab band, so the
             ' band blocks start at X_Punkt(2).
             Dim origin_material4 As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
             view.CreateHeatArea(a_Area, origin_material4)
 
             'Erdreich
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
             ' Material 3 fills the band from X_Punkt(4) through the wall columns of materials 5
             ' and 4 to the right edge.
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(4), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
             Dim origin_material5 As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
             view.CreateHeatArea(a_Area, origin_material5, , eMeshDensity.Low_Density)
 
 
             'Randbedingung
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
             ' This 0.02 m wide strip of layer 1 at the wall face takes material 2; material 1 only
             ' starts at X_Punkt(7).
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(6)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(7), Y_Punkt(6)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(7), Y_Punkt(7)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(7)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(6)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(6)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(7)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(7)))
             Dim origin_material6 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             view.CreateHeatArea(a_Area, origin_material6)
 
             'Erdreich
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(6)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(6)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(6)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(6)))
             Dim origin_material7 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             view.CreateHeatArea(a_Area, origin_material7, , eMeshDensity.Default_Intern)
 
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(7), Y_Punkt(6)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(6)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(7)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(7), Y_Punkt(7)))
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(6)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(6)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(7)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(7)))
             Dim origin_material8 As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
             view.CreateHeatArea(a_Area, origin_material8, , eMeshDensity.Default_Intern)
 
 
-            a_Area = New Brivelin.CyMath.Geo2D.Poly2
+            a_Area = New Torvolio.CyMath.Geo2D.Poly2
             ' A 0.05 m block of material 2 sits inside the slab band, between the fixed offsets
             ' X_Punkt(3) and X_Punkt(4).
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(3), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(4), Y_Punkt(4)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
-            a_Area.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(4)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
+            a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
             Dim origin_material9 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             view.CreateHeatArea(a_Area, origin_material9, , eMeshDensity.Default_Intern)
 
             'Innnere
 
-            Dim inside As New Brivelin.CyMath.Geo2D.Poly2
-            inside = New Brivelin.CyMath.Geo2D.Poly2
+            Dim inside As New Torvolio.CyMath.Geo2D.Poly2
+            inside = New Torvolio.CyMath.Geo2D.Poly2
             ' The upper inner boundary runs down the inner wall face from the top edge to the
             ' floor top, then along the floor top to the right edge.
-            inside.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(8)))
-            inside.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(7)))
-            inside.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(7)))
+            inside.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(8)))
+            inside.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(7)))
+            inside.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(7)))
             view.CreateHeatBoundary(BoundaryType.Inside, inside, _
 RB_Innen_2_Farbe, _
 RB_Innen_2_Text, _
@@ -207,14 +207,14 @@ RB_Innen_2_Psi_Rs, _
 RB_Innen_2_f_Temp, _
 RB_Innen_2_f_Rs)
 
-            inside = New Brivelin.CyMath.Geo2D.Poly2
-            inside = New Brivelin.CyMath.Geo2D.Poly2
+            inside = New Torvolio.CyMath.Geo2D.Poly2
+            inside = New Torvolio.CyMath.Geo2D.Poly2
             ' The second inner boundary runs up the inner face below the slab to Y_Punkt(3), then
             ' along the underside of the material-4 strip. It takes the same RB_Innen_2 values as
             ' the upper one.
-            inside.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(1)))
-            inside.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(3)))
-            inside.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(8), Y_Punkt(3)))
+            inside.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(1)))
+            inside.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(3)))
+            inside.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(3)))
             view.CreateHeatBoundary(BoundaryType.Inside, inside, _
 RB_Innen_2_Farbe, _
 RB_Innen_2_Text, _
@@ -224,12 +224,12 @@ RB_Innen_2_f_Temp, _
 RB_Innen_2_f_Rs)
 
             ' Aussenseite 1
-            Dim outside1 As New Brivelin.CyMath.Geo2D.Poly2
-            outside1 = New Brivelin.CyMath.Geo2D.Poly2
+            Dim outside1 As New Torvolio.CyMath.Geo2D.Poly2
+            outside1 = New Torvolio.CyMath.Geo2D.Poly2
             ' The outer boundary is the whole outer wall face, bottom to top. No boundary is set
             ' on the top, bottom or right edges.
-            outside1.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
-            outside1.AddPoint(New Brivelin.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
+            outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
+            outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
             view.CreateHeatBoundary(BoundaryType.Outside1, outside1, _
 RB_Aussen_1_Farbe, _
 RB_Aussen_1_Text, _
@@ -241,8 +241,8 @@ RB_Aussen_1_f_Rs)
 
             ' The section runs horizontally from the inner to the outer face at Y_Punkt(2), below
             ' the slab band, so U1 crosses only the wall columns of materials 4, 5 and 6.
-            Dim Punkt_U1 As New Brivelin.CyMath.Vector2(X_Punkt(6), Y_Punkt(2))
-            Dim Punkt_U2 As New Brivelin.CyMath.Vector2(X_Punkt(1), Y_Punkt(2))
+            Dim Punkt_U1 As New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(2))
+            Dim Punkt_U2 As New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(2))
             view.CreateUValueSection(Punkt_U1, Punkt_U2, "U1", s_Gesamt, 1)
 
             ' Only selections 0 and 2 set CalculationType; any other value, such as 1, leaves the
@@ -373,87 +373,87 @@ RB_Aussen_1_f_Rs)
         ' Vektoren werden bestimmt. Diese stellen die Abmessungen des Aufbaues dar.
         ' Alle Abmessungen werden von Punkt zu Punkt bestimmt.
         ' Der Koordinatenursprung ist die Oberkannte Boden.
-        Me.Punkt(1) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text) - CSng(Me.Dicke_Material_7.Text), _
+        Me.Punkt(1) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text) - CSng(Me.Dicke_Material_7.Text), _
                                                   Bodenplatte_ueberstand)
         ' Points 1 to 5 lie on the top edge at y equal to the soil extent, at the outer face and
         ' at the boundaries between layers 7, 6, 5 and 4. Points 6 to 10 repeat these x values on
         ' the bottom edge.
-        Me.Punkt(2) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text), _
+        Me.Punkt(2) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text), _
                                                   Bodenplatte_ueberstand)
-        Me.Punkt(3) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
+        Me.Punkt(3) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
                                                   Bodenplatte_ueberstand)
-        Me.Punkt(4) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text), _
+        Me.Punkt(4) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text), _
                                                   Bodenplatte_ueberstand)
-        Me.Punkt(5) = New Brivelin.CyMath.Vector2(0, _
+        Me.Punkt(5) = New Torvolio.CyMath.Vector2(0, _
                                                   Bodenplatte_ueberstand)
-        Me.Punkt(6) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text) - CSng(Me.Dicke_Material_7.Text), _
+        Me.Punkt(6) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text) - CSng(Me.Dicke_Material_7.Text), _
                                                   -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text) - Bodenplatte_ueberstand)
-        Me.Punkt(7) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text), _
+        Me.Punkt(7) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text), _
                                                   -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text) - Bodenplatte_ueberstand)
-        Me.Punkt(8) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
+        Me.Punkt(8) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
                                                   -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text) - Bodenplatte_ueberstand)
-        Me.Punkt(9) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text), _
+        Me.Punkt(9) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text), _
                                                   -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text) - Bodenplatte_ueberstand)
-        Me.Punkt(10) = New Brivelin.CyMath.Vector2(0, _
+        Me.Punkt(10) = New Torvolio.CyMath.Vector2(0, _
                                                  -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text) - Bodenplatte_ueberstand)
 
         ' Depths here use only fields 1 to 3, so there is no field-4 layer under the slab.
-        Me.Punkt(11) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
+        Me.Punkt(11) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
                                                    -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text))
-        Me.Punkt(12) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
+        Me.Punkt(12) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text), _
                                                    -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text))
 
         ' Aussenwand, weiter entfernt
-        Me.Punkt(13) = New Brivelin.CyMath.Vector2(0 + Bodenplatte_ueberstand, _
+        Me.Punkt(13) = New Torvolio.CyMath.Vector2(0 + Bodenplatte_ueberstand, _
                                                  -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text))
-        Me.Punkt(14) = New Brivelin.CyMath.Vector2(0 + Bodenplatte_ueberstand, _
+        Me.Punkt(14) = New Torvolio.CyMath.Vector2(0 + Bodenplatte_ueberstand, _
                                                  -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text))
 
         ' Innen 1
-        Me.Punkt(15) = New Brivelin.CyMath.Vector2(0, _
+        Me.Punkt(15) = New Torvolio.CyMath.Vector2(0, _
                                                    -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text))
 
         ' Innen 2
         ' Punkt(16) nicht nötig
-        Me.Punkt(16) = New Brivelin.CyMath.Vector2(0, 0)
+        Me.Punkt(16) = New Torvolio.CyMath.Vector2(0, 0)
 
         ' This is the same 0.02 m strip width next to the wall as in the areas of detail 80.
-        Me.Punkt(17) = New Brivelin.CyMath.Vector2(0.02, 0) ' Z.B. nach Oldenburg - DBZ 1999 Heft 3
+        Me.Punkt(17) = New Torvolio.CyMath.Vector2(0.02, 0) ' Z.B. nach Oldenburg - DBZ 1999 Heft 3
 
         ' Innen 1
-        Me.Punkt(18) = New Brivelin.CyMath.Vector2(0.02, _
+        Me.Punkt(18) = New Torvolio.CyMath.Vector2(0.02, _
                                                    -CSng(Me.Dicke_Material_1.Text))
         ' Aussen 1
-        Me.Punkt(19) = New Brivelin.CyMath.Vector2(0 + Bodenplatte_ueberstand, _
+        Me.Punkt(19) = New Torvolio.CyMath.Vector2(0 + Bodenplatte_ueberstand, _
                                                     -CSng(Me.Dicke_Material_1.Text))
         ' Aussen 2
         ' Punkt(20) nicht nötig
-        Me.Punkt(20) = New Brivelin.CyMath.Vector2(0 + Bodenplatte_ueberstand, 0)
+        Me.Punkt(20) = New Torvolio.CyMath.Vector2(0 + Bodenplatte_ueberstand, 0)
 
         ' Innen 2
-        Me.Punkt(21) = New Brivelin.CyMath.Vector2(0, _
+        Me.Punkt(21) = New Torvolio.CyMath.Vector2(0, _
                                                     -CSng(Me.Dicke_Material_1.Text))
         ' Bemaßungspunkte
 
-        Me.Punkt(22) = New Brivelin.CyMath.Vector2(0, Bodenplatte_ueberstand / 2)
+        Me.Punkt(22) = New Torvolio.CyMath.Vector2(0, Bodenplatte_ueberstand / 2)
 
-        Me.Punkt(23) = New Brivelin.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text) - CSng(Me.Dicke_Material_7.Text), _
+        Me.Punkt(23) = New Torvolio.CyMath.Vector2(-CSng(Me.Dicke_Material_4.Text) - CSng(Me.Dicke_Material_5.Text) - CSng(Me.Dicke_Material_6.Text) - CSng(Me.Dicke_Material_7.Text), _
                                                    Bodenplatte_ueberstand / 2)
-        Me.Punkt(24) = New Brivelin.CyMath.Vector2(0, -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text))
+        Me.Punkt(24) = New Torvolio.CyMath.Vector2(0, -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text))
 
         ' Bemaße Bodenplatte
-        Me.Punkt(50) = New Brivelin.CyMath.Vector2(Me.Punkt(1).x, Me.Punkt(6).y)
+        Me.Punkt(50) = New Torvolio.CyMath.Vector2(Me.Punkt(1).x, Me.Punkt(6).y)
 
         ' Points 50 and 51 are the bottom-left and top-left corners of the model.
-        Me.Punkt(51) = New Brivelin.CyMath.Vector2(Me.Punkt(1).x, Me.Punkt(1).y)
+        Me.Punkt(51) = New Torvolio.CyMath.Vector2(Me.Punkt(1).x, Me.Punkt(1).y)
 
         ' This point is midway between the inner wall face and the right edge, at half the soil
         ' extent above the floor top. Point 55 shares its x, halfway down the soil below layer 3.
-        Me.Punkt(54) = New Brivelin.CyMath.Vector2(Bodenplatte_ueberstand / 2, Me.Punkt(22).y)
-        Me.Punkt(55) = New Brivelin.CyMath.Vector2(Bodenplatte_ueberstand / 2, -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text) - Bodenplatte_ueberstand / 2)
+        Me.Punkt(54) = New Torvolio.CyMath.Vector2(Bodenplatte_ueberstand / 2, Me.Punkt(22).y)
+        Me.Punkt(55) = New Torvolio.CyMath.Vector2(Bodenplatte_ueberstand / 2, -CSng(Me.Dicke_Material_1.Text) - CSng(Me.Dicke_Material_2.Text) - CSng(Me.Dicke_Material_3.Text) - Bodenplatte_ueberstand / 2)
 
         ' This is 0.3 above the top inner wall corner, where the detail name is placed.
-        Me.Punkt(100) = New Brivelin.CyMath.Vector2(Me.Punkt(5).x, Me.Punkt(5).y + 0.3)
+        Me.Punkt(100) = New Torvolio.CyMath.Vector2(Me.Punkt(5).x, Me.Punkt(5).y + 0.3)
 
         ' This equals Punkt(1).y - Punkt(6).y, the full model height. With the defaults: 1 + 1 +
         ' 0.05 + 0.03 + 0.18 = 2.26.

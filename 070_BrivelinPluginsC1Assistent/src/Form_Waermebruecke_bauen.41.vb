@@ -1,15 +1,15 @@
 Option Explicit On
 Option Strict On
 
-Imports Brivelin.CyCore
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI
-Imports Brivelin.CyPlugIn
+Imports Torvolio.CyCore
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI
+Imports Torvolio.CyPlugIn
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
 	Inherits System.Windows.Forms.Form

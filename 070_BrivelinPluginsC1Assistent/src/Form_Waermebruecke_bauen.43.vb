@@ -1,12 +1,12 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.GraphicElements
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyGUI.WinForms
+Imports Torvolio.CyCore
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.GraphicElements
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyGUI.WinForms
 Imports Brivelin.PlugIns.PsiTherm
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 

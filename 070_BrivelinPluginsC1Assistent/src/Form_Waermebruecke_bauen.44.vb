@@ -1,12 +1,12 @@
 Imports DevComponents.DotNetBar2
-Imports Brivelin.CyGUI
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyMath
+Imports Torvolio.CyGUI
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyMath
 Imports System.Math
 Imports Brivelin.Plugins.C1Assistent.Textkonstanten
 Imports DevComponents.Editors
 Imports DevComponents.AdvTree
-Imports Brivelin.CyPlugin
+Imports Torvolio.CyPlugIn
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
 

@@ -1,16 +1,16 @@
 Imports DevComponents.DotNetBar
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC.CodeUtils
-Imports Brivelin.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa.CodeUtils
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.CoreRibbon
-Imports Brivelin.CyGUI.Controls
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyPlugIn.Utils
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.CoreRibbon
+Imports Torvolio.CyGUI.Controls
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyPlugIn.Utils
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,12 +1,12 @@
 Imports Brivelin.PlugIns
-Imports Brivelin.CyCore
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.Plugins.PsiTherm
-Imports Brivelin.CyAEC.WaP
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa.WaP
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 
@@ -134,7 +134,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Auswahl_f_Rsi As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
         ' Must run before any Punkt or Wirkungslaenge value is read below.
         Detail_90_Abmessungen()
-        Dim View_1 As IView = Brivelin.CyCore.Application.ActiveView
+        Dim View_1 As IView = Torvolio.CyCore.Application.ActiveView
         Dim PsiThermView As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(View_1, 20)
         ' With no view, the dialog stays open and nothing is built.
         If PsiThermView Is Nothing Then Exit Sub
@@ -389,7 +389,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Auswahl_f_Rsi As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
         ' Runs before the view is created, as in detail 90.
         Detail_91_Abmessungen()
-        Dim View_1 As IView = Brivelin.CyCore.Application.ActiveView
+        Dim View_1 As IView = Torvolio.CyCore.Application.ActiveView
         Dim PsiThermView As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(View_1, 20)
         ' Same early exit as detail 90: with no view, the dialog stays open.
         If PsiThermView Is Nothing Then Exit Sub
@@ -419,7 +419,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         Dim Auswahl_f_Rsi As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
         Detail_92_Abmessungen()
-        Dim View_1 As IView = Brivelin.CyCore.Application.ActiveView
+        Dim View_1 As IView = Torvolio.CyCore.Application.ActiveView
         Dim PsiThermView As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(View_1, 20)
         If PsiThermView Is Nothing Then Exit Sub
 
@@ -447,7 +447,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         Dim Auswahl_f_Rsi As Integer = VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
         Detail_93_Abmessungen()
-        Dim View_1 As IView = Brivelin.CyCore.Application.ActiveView
+        Dim View_1 As IView = Torvolio.CyCore.Application.ActiveView
         Dim PsiThermView As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(View_1, 20)
         If PsiThermView Is Nothing Then Exit Sub
 

@@ -1,8 +1,8 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
 Imports Brivelin.PlugIns.PsiTherm
 
 Partial Public Class Form_Waermebruecke_bauen

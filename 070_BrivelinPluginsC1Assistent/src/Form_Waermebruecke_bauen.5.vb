@@ -1,5 +1,5 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,8 +1,8 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 

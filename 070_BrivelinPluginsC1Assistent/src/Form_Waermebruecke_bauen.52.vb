@@ -1,6 +1,6 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyMath
-Imports Brivelin.CyAEC
+Imports Torvolio.CyMath
+Imports Torvolio.CaltaRa
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -154,7 +154,7 @@ Partial Public Class Form_Waermebruecke_bauen
         'Detailelement 1
         Detail_130_Abmessungen()
 
-        Dim PsiView As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView
+        Dim PsiView As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView
         Dim pth_det As PsiTherm.IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(PsiView, 20)
 
         ' If no detail view is created, nothing is built and the form stays open.
@@ -361,7 +361,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Masskette_einfuegen(pth_det, Punkt(14), Punkt(28), -0.2, "AD")
 
             Text_einfuegen(pth_det, Punkt(44), My.Resources.Text_Beheizt)
-            Text_einfuegen(pth_det, Punkt(100), My.Resources.Name_Auswahl_130, Brivelin.CyGUI.Drawing.HAlignment.center)
+            Text_einfuegen(pth_det, Punkt(100), My.Resources.Name_Auswahl_130, Torvolio.CyGUI.Drawing.HAlignment.center)
 
             'Luftschichten des Holzes eintragen
             Daemmung_einfuegen(pth_det, Punkt(14), Punkt(16), Punkt(10))
@@ -374,7 +374,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             'Fensters aktivieren
 
-            Brivelin.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
             ' The form closes only after a detail view exists and has been activated.
             Me.Close()
 
@@ -412,14 +412,14 @@ Partial Public Class Form_Waermebruecke_bauen
         'Detailelement 1
         Detail_131_Abmessungen()
 
-        Dim PsiView As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView
+        Dim PsiView As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView
         Dim pth_det As PsiTherm.IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(PsiView, 20)
 
         If pth_det IsNot Nothing Then
             pth_det.ZoomAll()
 
             'Fensters aktivieren
-            Brivelin.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
             Me.Close()
 
         End If
@@ -453,7 +453,7 @@ Partial Public Class Form_Waermebruecke_bauen
         'Detailelement 1
         Detail_132_Abmessungen()
 
-        Dim PsiView As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView
+        Dim PsiView As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView
         Dim pth_det As PsiTherm.IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(PsiView, 20)
 
         If pth_det IsNot Nothing Then
@@ -461,7 +461,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             'Fensters aktivieren
 
-            Brivelin.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
 
             Me.Close()
 
@@ -495,7 +495,7 @@ Partial Public Class Form_Waermebruecke_bauen
         'Detailelement 1
         Detail_133_Abmessungen()
 
-        Dim PsiView As Brivelin.CyCore.IView = Brivelin.CyCore.Application.ActiveView
+        Dim PsiView As Torvolio.CyCore.IView = Torvolio.CyCore.Application.ActiveView
         Dim pth_det As PsiTherm.IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(PsiView, 20)
 
         If pth_det IsNot Nothing Then
@@ -503,7 +503,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             'Fensters aktivieren
 
-            Brivelin.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(pth_det.ParentView)
 
             Me.Close()
 

@@ -1,4 +1,4 @@
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa.Materials
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
 

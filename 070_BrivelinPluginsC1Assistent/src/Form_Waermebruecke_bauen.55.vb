@@ -1,10 +1,10 @@
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath
+Imports Torvolio.CyMath
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Public Class Form_Waermebruecke_bauen

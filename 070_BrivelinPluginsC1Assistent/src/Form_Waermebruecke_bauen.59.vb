@@ -1,11 +1,11 @@
 Option Strict Off
 Option Explicit On
 
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
 Imports Microsoft.VisualBasic.Compatibility
 

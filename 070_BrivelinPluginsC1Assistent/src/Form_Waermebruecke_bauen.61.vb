@@ -1,11 +1,11 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
@@ -39,7 +39,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' contour is built.
             Detail_1010071_Abmessungen()
 
-            Dim aView As IView = Brivelin.CyCore.Application.ActiveView
+            Dim aView As IView = Torvolio.CyCore.Application.ActiveView
             'Create a new psi-therm detail view and add it to the current TORVOLIO document.
             Dim aDetail As IPsiDetailElement = PsiTherm.PsiTherm.PsiThermObject.CreatePsiThermView(aView, 20)
             ' The form stays open when no view was created, and no message is shown.
@@ -281,7 +281,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
 
             aDetail.ZoomAll()
-            Brivelin.CyCore.Application.OnMdiChildActivate(aDetail.ParentView)
+            Torvolio.CyCore.Application.OnMdiChildActivate(aDetail.ParentView)
             ' The form closes only after every element was placed. On an exception the message box
             ' shows instead and the form stays open.
             Me.Close()
@@ -373,141 +373,141 @@ Partial Public Class Form_Waermebruecke_bauen
         ReDim Wirkungslaenge(2)
 
         'Fenster
-        Punkt(1) = New Brivelin.CyMath.Vector2(0, 0)
-        Punkt(2) = New Brivelin.CyMath.Vector2(0, 0 - d_Putz - d_Armierung)
-        Punkt(3) = New Brivelin.CyMath.Vector2(H, 0)
-        Punkt(4) = New Brivelin.CyMath.Vector2(H, 0 - d_Putz - d_Armierung)
+        Punkt(1) = New Torvolio.CyMath.Vector2(0, 0)
+        Punkt(2) = New Torvolio.CyMath.Vector2(0, 0 - d_Putz - d_Armierung)
+        Punkt(3) = New Torvolio.CyMath.Vector2(H, 0)
+        Punkt(4) = New Torvolio.CyMath.Vector2(H, 0 - d_Putz - d_Armierung)
 
-        Punkt(5) = New Brivelin.CyMath.Vector2(0.02, 0)
-        Punkt(6) = New Brivelin.CyMath.Vector2(0.02, 0 - d_Putz)
-        Punkt(7) = New Brivelin.CyMath.Vector2(0.02, 0 - d_Putz - d_Armierung / 2)
-        Punkt(8) = New Brivelin.CyMath.Vector2(0.02, 0 - d_Putz - d_Armierung)
+        Punkt(5) = New Torvolio.CyMath.Vector2(0.02, 0)
+        Punkt(6) = New Torvolio.CyMath.Vector2(0.02, 0 - d_Putz)
+        Punkt(7) = New Torvolio.CyMath.Vector2(0.02, 0 - d_Putz - d_Armierung / 2)
+        Punkt(8) = New Torvolio.CyMath.Vector2(0.02, 0 - d_Putz - d_Armierung)
 
-        Punkt(9) = New Brivelin.CyMath.Vector2(H, 0 - d_Putz)
-        Punkt(10) = New Brivelin.CyMath.Vector2(H, 0 - d_Putz - d_Armierung / 2)
+        Punkt(9) = New Torvolio.CyMath.Vector2(H, 0 - d_Putz)
+        Punkt(10) = New Torvolio.CyMath.Vector2(H, 0 - d_Putz - d_Armierung / 2)
 
         'Decke
         Punkt(20) = Punkt(2)
-        Punkt(21) = New Brivelin.CyMath.Vector2(0 - d_b, 0 - d_Putz - d_Armierung)
-        Punkt(22) = New Brivelin.CyMath.Vector2(0 - d_b, H)
-        Punkt(23) = New Brivelin.CyMath.Vector2(0, H)
+        Punkt(21) = New Torvolio.CyMath.Vector2(0 - d_b, 0 - d_Putz - d_Armierung)
+        Punkt(22) = New Torvolio.CyMath.Vector2(0 - d_b, H)
+        Punkt(23) = New Torvolio.CyMath.Vector2(0, H)
 
         'Stuetze
         Punkt(30) = Punkt(21)
-        Punkt(31) = New Brivelin.CyMath.Vector2(0 - d_b - d_c, 0 - d_Putz - d_Armierung)
-        Punkt(32) = New Brivelin.CyMath.Vector2(0 - d_b - d_c, H)
+        Punkt(31) = New Torvolio.CyMath.Vector2(0 - d_b - d_c, 0 - d_Putz - d_Armierung)
+        Punkt(32) = New Torvolio.CyMath.Vector2(0 - d_b - d_c, H)
         Punkt(33) = Punkt(22)
 
         'YTONG Wand
         Punkt(40) = Punkt(31)
-        Punkt(41) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung)
-        Punkt(42) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1, H)
+        Punkt(41) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung)
+        Punkt(42) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1, H)
         Punkt(43) = Punkt(32)
 
         'beheizt
         Punkt(50) = Punkt(41)
-        Punkt(51) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung)
-        Punkt(52) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, H)
+        Punkt(51) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung)
+        Punkt(52) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, H)
         Punkt(53) = Punkt(42)
 
         'unbeheizt
         '3
-        Punkt(60) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(61) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(62) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h, 0 - d_Putz - d_Armierung - d_a - H)
-        Punkt(63) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung - d_a - H)
-        Punkt(64) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung)
-        Punkt(65) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h, 0 - d_Putz - d_Armierung)
+        Punkt(60) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(61) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(62) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h, 0 - d_Putz - d_Armierung - d_a - H)
+        Punkt(63) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung - d_a - H)
+        Punkt(64) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung)
+        Punkt(65) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h, 0 - d_Putz - d_Armierung)
 
         '2
         Punkt(70) = Punkt(61)
-        Punkt(71) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(72) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i, 0 - d_Putz - d_Armierung - d_a - H)
+        Punkt(71) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(72) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i, 0 - d_Putz - d_Armierung - d_a - H)
         Punkt(73) = Punkt(62)
 
         Punkt(80) = Punkt(71)
-        Punkt(81) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(82) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a - H)
+        Punkt(81) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(82) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a - H)
         Punkt(83) = Punkt(72)
 
 
         ' Points given as copies of earlier ones make neighbouring areas share exact corners.
         Punkt(100) = Punkt(4)
-        Punkt(101) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h - d_b3, 0 - d_Putz - d_Armierung)
-        Punkt(102) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h - d_b3, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(103) = New Brivelin.CyMath.Vector2(H, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(101) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h - d_b3, 0 - d_Putz - d_Armierung)
+        Punkt(102) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h - d_b3, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(103) = New Torvolio.CyMath.Vector2(H, 0 - d_Putz - d_Armierung - d_a)
 
         'unten Rechts
-        Punkt(110) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung)
+        Punkt(110) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung)
         Punkt(111) = Punkt(101)
         Punkt(112) = Punkt(102)
-        Punkt(113) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(113) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung - d_a)
 
         'unten Mitte
-        Punkt(120) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung)
-        Punkt(121) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung)
-        Punkt(122) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(123) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(120) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung)
+        Punkt(121) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung)
+        Punkt(122) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2 + d_b2, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(123) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung - d_a)
 
         'unbeheizt2
         'oben
-        Punkt(130) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung)
-        Punkt(131) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung)
-        Punkt(132) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(133) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(130) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung)
+        Punkt(131) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung)
+        Punkt(132) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 + d_h2, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(133) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung - d_a)
 
         'unten
-        Punkt(140) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung)
-        Punkt(141) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung)
-        Punkt(142) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung - d_a)
-        Punkt(143) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(140) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung)
+        Punkt(141) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung)
+        Punkt(142) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1, 0 - d_Putz - d_Armierung - d_a)
+        Punkt(143) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a)
 
         'Kontour(150)
         'Kältebrücke
-        Punkt(150) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung)
-        Punkt(151) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a - H)
-        Punkt(152) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i - 1, 0 - d_Putz - d_Armierung - d_a - H)
-        Punkt(153) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i - 1, 0 - d_Putz - d_Armierung)
+        Punkt(150) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung)
+        Punkt(151) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a - H)
+        Punkt(152) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i - 1, 0 - d_Putz - d_Armierung - d_a - H)
+        Punkt(153) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i - 1, 0 - d_Putz - d_Armierung)
 
         'Randbed(200)
         'U-Wert
-        Punkt(200) = New Brivelin.CyMath.Vector2(0, H / 2)
-        Punkt(201) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, H / 2)
+        Punkt(200) = New Torvolio.CyMath.Vector2(0, H / 2)
+        Punkt(201) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, H / 2)
         '1
-        Punkt(202) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung - d_a - H / 2)
-        Punkt(203) = New Brivelin.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a - H / 2)
+        Punkt(202) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i + d_i + d_h + d_b, 0 - d_Putz - d_Armierung - d_a - H / 2)
+        Punkt(203) = New Torvolio.CyMath.Vector2(0 - d_b - d_c - d_h1 - d_i, 0 - d_Putz - d_Armierung - d_a - H / 2)
 
         'Bemassung
         'interior 1
-        Punkt(210) = New Brivelin.CyMath.Vector2(H / 2, H / 2)
-        Punkt(211) = New Brivelin.CyMath.Vector2(H / 2, 0 - d_Putz - d_Armierung - d_a - H / 2)
+        Punkt(210) = New Torvolio.CyMath.Vector2(H / 2, H / 2)
+        Punkt(211) = New Torvolio.CyMath.Vector2(H / 2, 0 - d_Putz - d_Armierung - d_a - H / 2)
         ' The text is centred between the outer face of d_h1 and the right edge, 0.3 above the
         ' top.
-        Punkt(212) = New Brivelin.CyMath.Vector2((Punkt(41).x + Punkt(3).x) / 2, Punkt(42).y + 0.3)
+        Punkt(212) = New Torvolio.CyMath.Vector2((Punkt(41).x + Punkt(3).x) / 2, Punkt(42).y + 0.3)
 
         'Mass1
-        Punkt(220) = New Brivelin.CyMath.Vector2(Punkt(51).x, Punkt(41).y)
-        Punkt(221) = New Brivelin.CyMath.Vector2(Punkt(51).x, Punkt(42).y)
-        Punkt(222) = New Brivelin.CyMath.Vector2(Punkt(51).x, Punkt(82).y)
-        Punkt(223) = New Brivelin.CyMath.Vector2(Punkt(51).x, Punkt(140).y)
+        Punkt(220) = New Torvolio.CyMath.Vector2(Punkt(51).x, Punkt(41).y)
+        Punkt(221) = New Torvolio.CyMath.Vector2(Punkt(51).x, Punkt(42).y)
+        Punkt(222) = New Torvolio.CyMath.Vector2(Punkt(51).x, Punkt(82).y)
+        Punkt(223) = New Torvolio.CyMath.Vector2(Punkt(51).x, Punkt(140).y)
 
         'InInterior 62 Ende
-        Punkt(244) = New Brivelin.CyMath.Vector2(H / 2 + 0.1, Punkt(3).y - d_Putz - d_Armierung - d_a / 2)
-        Punkt(245) = New Brivelin.CyMath.Vector2(H / 2 + 0.1, Punkt(3).y + 0.2)
+        Punkt(244) = New Torvolio.CyMath.Vector2(H / 2 + 0.1, Punkt(3).y - d_Putz - d_Armierung - d_a / 2)
+        Punkt(245) = New Torvolio.CyMath.Vector2(H / 2 + 0.1, Punkt(3).y + 0.2)
 
         ' Each flag starts in the middle of its layer and ends 0.1 right of x = 0. The rows at
         ' 0.1, 0.18, 0.26 and 0.34 above H / 2 stack the labels 0.08 apart.
-        Punkt(246) = New Brivelin.CyMath.Vector2(Punkt(1).x - d_b / 2, H / 2 + 0.1)
-        Punkt(247) = New Brivelin.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.1)
-        Punkt(248) = New Brivelin.CyMath.Vector2(Punkt(1).x - d_b - d_c / 2, H / 2 + 0.18)
-        Punkt(249) = New Brivelin.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.18)
-        Punkt(250) = New Brivelin.CyMath.Vector2(Punkt(1).x - d_b - d_c - d_h1 / 2, H / 2 + 0.26)
-        Punkt(251) = New Brivelin.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.26)
-        Punkt(252) = New Brivelin.CyMath.Vector2(Punkt(1).x - d_b - d_c - d_h1 - d_i / 2, H / 2 + 0.34)
-        Punkt(253) = New Brivelin.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.34)
-        Punkt(254) = New Brivelin.CyMath.Vector2(Punkt(1).x - d_b - d_c - d_h1 - d_i + d_i + d_h / 2, d_Putz - d_Armierung - d_a - H / 2 - 0.2)
+        Punkt(246) = New Torvolio.CyMath.Vector2(Punkt(1).x - d_b / 2, H / 2 + 0.1)
+        Punkt(247) = New Torvolio.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.1)
+        Punkt(248) = New Torvolio.CyMath.Vector2(Punkt(1).x - d_b - d_c / 2, H / 2 + 0.18)
+        Punkt(249) = New Torvolio.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.18)
+        Punkt(250) = New Torvolio.CyMath.Vector2(Punkt(1).x - d_b - d_c - d_h1 / 2, H / 2 + 0.26)
+        Punkt(251) = New Torvolio.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.26)
+        Punkt(252) = New Torvolio.CyMath.Vector2(Punkt(1).x - d_b - d_c - d_h1 - d_i / 2, H / 2 + 0.34)
+        Punkt(253) = New Torvolio.CyMath.Vector2(Punkt(1).x + 0.1, H / 2 + 0.34)
+        Punkt(254) = New Torvolio.CyMath.Vector2(Punkt(1).x - d_b - d_c - d_h1 - d_i + d_i + d_h / 2, d_Putz - d_Armierung - d_a - H / 2 - 0.2)
         'InInterior 62 Ende
-        Punkt(255) = New Brivelin.CyMath.Vector2(Punkt(63).x + 0.1, d_Putz - d_Armierung - d_a - H / 2 - 0.2)
+        Punkt(255) = New Torvolio.CyMath.Vector2(Punkt(63).x + 0.1, d_Putz - d_Armierung - d_a - H / 2 - 0.2)
 
         'Wirkungslänge
         Wirkungslaenge(1) = H + d_Putz + d_Armierung

@@ -1,11 +1,11 @@
 #Region "USING"
 
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
 
 #End Region ' USING

@@ -1,13 +1,13 @@
 Imports System.Convert
 Imports System.Math
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyCore
-Imports Brivelin.PrilaZo
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.PrilaZo
 Imports Brivelin.PlugIns.PsiTherm.BoundaryType
 Imports Microsoft.VisualBasic.Compatibility
 

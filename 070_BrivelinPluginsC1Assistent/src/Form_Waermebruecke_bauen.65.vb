@@ -1,7 +1,7 @@
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyPlugIn
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyPlugIn
 
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -1,17 +1,17 @@
 Option Explicit On
 
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGui
-Imports Brivelin.CyGui.Drawing
-Imports Brivelin.CyGui.Core
-Imports Brivelin.CyCore
-Imports Brivelin.CyCore.Application
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyGUI.Core
+Imports Torvolio.CyCore
+Imports Torvolio.CyCore.Application
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.Plugins.Waermebruecke
-Imports Brivelin.CyCore.Dynamic.Collections.PropertyCollection
+Imports Torvolio.CyCore.Dynamic.Collections.PropertyCollection
 Imports Microsoft.VisualBasic.Compatibility
 Imports Microsoft.Win32
 

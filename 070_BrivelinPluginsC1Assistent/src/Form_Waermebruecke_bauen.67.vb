@@ -1,4 +1,4 @@
-Imports Brivelin.CyMath
+Imports Torvolio.CyMath
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,9 +1,9 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyCore.HF_basic
-Imports Brivelin.CyMath.HF_Vector
-Imports Brivelin.CyCore
-Imports Brivelin.CyGui
-Imports Brivelin.CyMath
+Imports Torvolio.CyCore.HF_basic
+Imports Torvolio.CyMath.HF_Vector
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
 
 Imports Brivelin.PsiThermHeatFlow
 Imports Brivelin.PsiThermGeometry

@@ -1,10 +1,10 @@
-Imports Brivelin.CyAEC
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyPlugIn
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyPlugIn
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.Plugins.PsiTherm
 Imports System.Math
 Imports Microsoft.VisualBasic.Compatibility

@@ -1,6 +1,6 @@
 Imports CyAEC
-Imports Brivelin.CyMath
-Imports Brivelin.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.CyGUI
 Imports System.Media
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

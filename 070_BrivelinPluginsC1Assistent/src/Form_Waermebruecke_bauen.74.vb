@@ -8,15 +8,15 @@ Imports DevComponents.DotNetBar
 
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
-Imports CyCore = Brivelin.CyCore
-Imports CyGUI = Brivelin.CyGUI
-Imports CyMath = Brivelin.CyMath
-Imports CyUtil = Brivelin.PrilaZo
+Imports CyCore = Torvolio.CyCore
+Imports CyGUI = Torvolio.CyGUI
+Imports CyMath = Torvolio.CyMath
+Imports CyUtil = Torvolio.PrilaZo
 
-Imports CyAEC = Brivelin.CyAEC
+Imports CyAEC = Torvolio.CaltaRa
 
 Imports CyPsiTherm = Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath.Utility
+Imports Torvolio.CyMath.Utility
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,10 +1,10 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC
+Imports Torvolio.CyGUI
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Public Class Form_Waermebruecke_bauen

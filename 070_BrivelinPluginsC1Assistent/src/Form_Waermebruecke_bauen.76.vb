@@ -1,14 +1,14 @@
 Imports Microsoft.VisualBasic.Compatibility
 Imports Brivelin
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyPlugIn
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.PrilaZo
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyPlugIn
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.PrilaZo
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

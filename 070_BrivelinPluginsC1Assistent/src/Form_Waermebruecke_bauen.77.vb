@@ -1,12 +1,12 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyCore
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyGUI.Drawing.Primitives
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyGUI.Drawing.Primitives
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -1,9 +1,9 @@
 Imports Microsoft.VisualBasic.Compatibility.VB6
-Imports Brivelin.CyAEC
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.Plugins.C1Assistent.My.Resources

@@ -2,20 +2,20 @@ Imports System.Windows.Forms.Form
 
 Imports Microsoft.VisualBasic.Compatibility
 
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 
 Imports DevComponents.DotNetBar
 
-Imports Brivelin.PrilaZo.Math
+Imports Torvolio.PrilaZo.Math
 
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 Imports Brivelin.Plugins.PsiTherm
 
 
@@ -48,8 +48,8 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Detail_103007_Abmessungen()
 
             ' Baustelle finden
-            Dim objActiveView As Brivelin.CyCore.IView
-            objActiveView = Brivelin.CyCore.Application.ActiveView
+            Dim objActiveView As Torvolio.CyCore.IView
+            objActiveView = Torvolio.CyCore.Application.ActiveView
 
             ' Prüfen, ob die insertierte View ein PsiTherm.View ist
             Dim psiThermPsiDetail As Brivelin.PlugIns.PsiTherm.IPsiDetailElement

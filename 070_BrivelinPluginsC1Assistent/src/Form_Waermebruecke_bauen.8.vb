@@ -2,14 +2,14 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits Form

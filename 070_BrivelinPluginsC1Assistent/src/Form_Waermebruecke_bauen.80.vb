@@ -206,9 +206,9 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
 
             ' Texteingaben
-            Text_einfuegen(PsiThermDetail, Punkt(210), My.Resources.Text_Beheizt, Brivelin.CyGUI.Drawing.HAlignment.Center)
-            Text_einfuegen(PsiThermDetail, Punkt(211), My.Resources.Text_Beheizt, Brivelin.CyGUI.Drawing.HAlignment.Center)
-            Text_einfuegen(PsiThermDetail, Punkt(212), My.Resources.Name_Auswahl_103_008, Brivelin.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(PsiThermDetail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(PsiThermDetail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(PsiThermDetail, Punkt(212), My.Resources.Name_Auswahl_103_008, Torvolio.CyGUI.Drawing.HAlignment.Center)
 
             If Beschriftung = True Then
                 Fahne_einfuegen(PsiThermDetail, Punkt(240), Punkt(241), "1", "SN")
@@ -238,7 +238,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim numMat As Integer
         Dim numMaterial As Integer
         ' Index 0 is never used; materials sit at 1 to numMaterial.
-        Dim Material(10) As Brivelin.CyAEC.Materials.IAECMaterial
+        Dim Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Berechungsart_Setzen(1, False, False, False, False, False, False)
         numMaterial = 8

@@ -1,11 +1,11 @@
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyGUI
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CyGUI
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Public Class Form_Waermebruecke_bauen

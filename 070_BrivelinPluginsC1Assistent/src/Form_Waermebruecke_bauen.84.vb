@@ -1,11 +1,11 @@
 Imports Microsoft.VisualBasic.Compatibility
 Imports Brivelin.PlugIns
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 
 Partial Public Class Form_Waermebruecke_bauen

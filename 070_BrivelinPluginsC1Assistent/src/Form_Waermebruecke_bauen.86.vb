@@ -1,8 +1,8 @@
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath
-Imports Brivelin.CyAEC
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath
+Imports Torvolio.CaltaRa
 Imports Brivelin.PlugIns.PsiTherm
 Imports DevComponents.DotNetBar
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6

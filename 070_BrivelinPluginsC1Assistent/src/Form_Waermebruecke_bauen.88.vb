@@ -1,11 +1,11 @@
 Imports Brivelin
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyGUI.UI
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyMath.Geo2D
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyGUI.UI
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyMath.Geo2D
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 Imports Microsoft.VisualBasic.Compatibility.VB6
 

@@ -5,17 +5,17 @@ Imports System.Math
 Imports System
 Imports Microsoft.VisualBasic.Compatibility
 
-Imports Brivelin.CyCore
-Imports Brivelin.PrilaZo
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyGUI.TORVOLIOObject
-Imports Brivelin.CyGUI.Measure.Style
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyCore
+Imports Torvolio.PrilaZo
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CyGUI.TORVOLIOObject
+Imports Torvolio.CyGUI.Measure.Style
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports System.Drawing
 
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
 Imports Brivelin.PlugIns.PsiTherm
 

@@ -1,5 +1,5 @@
 Imports Brivelin.PsiTherm
-Imports Brivelin.CyMath
+Imports Torvolio.CyMath
 Imports System.Math
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

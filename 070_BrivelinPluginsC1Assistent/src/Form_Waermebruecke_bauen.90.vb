@@ -1,8 +1,8 @@
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
 Imports Microsoft.VisualBasic.Compatibility
 

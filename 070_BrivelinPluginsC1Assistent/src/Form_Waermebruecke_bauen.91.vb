@@ -4,7 +4,7 @@ Imports System.Drawing.Drawing2D
 Imports DevComponents.DotNetBar
 
 Imports Brivelin.PsiTherm.Detailkonstruktionen
-Imports Brivelin.CyMath
+Imports Torvolio.CyMath
 Imports Brivelin.C1Assistent.Helfer
 
 

@@ -1,11 +1,11 @@
 #Region "Imports"
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyAEC
-Imports Brivelin.CyCore
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyCore
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CyGUI.Drawing
 Imports Microsoft.VisualBasic.Compatibility
 #End Region
 

@@ -1,8 +1,8 @@
 Imports Microsoft.VisualBasic.Compatibility
 Imports Brivelin.ZenlaFen
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

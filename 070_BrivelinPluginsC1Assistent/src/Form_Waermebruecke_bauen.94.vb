@@ -1,9 +1,9 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI.Drawing
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.CyMath
 Imports Brivelin.PlugIns.PsiTherm
 
 Partial Public Class Form_Waermebruecke_bauen

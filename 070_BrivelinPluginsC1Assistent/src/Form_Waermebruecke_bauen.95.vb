@@ -1,11 +1,11 @@
 Imports System.Math
-Imports Brivelin.CyGUI
-Imports Brivelin.CyMath
-Imports Brivelin.PrilaZo
+Imports Torvolio.CyGUI
+Imports Torvolio.CyMath
+Imports Torvolio.PrilaZo
 Imports DevComponents.DotNetBar
 Imports DevComponents.Editors
 Imports DevComponents.DotNetBar.Controls
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -1,13 +1,13 @@
 Option Explicit On
 Option Strict Off
 
-Imports Brivelin.CyCore
+Imports Torvolio.CyCore
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

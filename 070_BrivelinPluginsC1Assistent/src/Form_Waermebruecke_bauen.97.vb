@@ -1,5 +1,5 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyMath.Geo2D
+Imports Torvolio.CyMath
+Imports Torvolio.CyMath.Geo2D
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form
@@ -303,24 +303,24 @@ Partial Public Class Form_Waermebruecke_bauen
             ' When no view is created, this returns without a message and the form stays open.
             If Detail Is Nothing Then Exit Sub
 
-            Dim EPS As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim EPS2 As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim EPS3 As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim Stahl As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim Folie As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim MDF3000 As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim PUR As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim EPS_Verguss As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim XPS_300 As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim Metallschraube As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim Alu_Material As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim XPS_300Schlitz As Brivelin.CyAEC.Materials.IAECMaterial
+            Dim EPS As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim EPS2 As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim EPS3 As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim Stahl As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim Folie As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim MDF3000 As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim PUR As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim EPS_Verguss As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim XPS_300 As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim Metallschraube As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim Alu_Material As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim XPS_300Schlitz As Torvolio.CaltaRa.Materials.IAECMaterial
 
-            Dim XPS_300Keil As Brivelin.CyAEC.Materials.IAECMaterial
+            Dim XPS_300Keil As Torvolio.CaltaRa.Materials.IAECMaterial
 
-            Dim unsichtbar As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim unsichtbar2 As Brivelin.CyAEC.Materials.IAECMaterial
-            Dim unsichtbar4 As Brivelin.CyAEC.Materials.IAECMaterial
+            Dim unsichtbar As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim unsichtbar2 As Torvolio.CaltaRa.Materials.IAECMaterial
+            Dim unsichtbar4 As Torvolio.CaltaRa.Materials.IAECMaterial
 
             ' The material comes from the slot passed to CreateHeatArea, not from the polygon's
             ' variable name. For example, the area named MDF3000Material gets
@@ -555,10 +555,10 @@ Partial Public Class Form_Waermebruecke_bauen
                 Masskette_einfuegen(Detail, Punkt(222), Punkt(223), -0.3, "AD")
             End If
 
-            Text_einfuegen(Detail, Punkt(210), My.Resources.Text_Beheizt, Brivelin.CyGUI.Drawing.HAlignment.HAlign_CENTER)
-            Text_einfuegen(Detail, Punkt(211), My.Resources.Text_Beheizt, Brivelin.CyGUI.Drawing.HAlignment.HAlign_CENTER)
+            Text_einfuegen(Detail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.HAlign_CENTER)
+            Text_einfuegen(Detail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.HAlign_CENTER)
 
-            Text_einfuegen(Detail, Punkt(212), My.Resources.Name_Auswahl_107_004, Brivelin.CyGUI.Drawing.HAlignment.HAlign_CENTER)
+            Text_einfuegen(Detail, Punkt(212), My.Resources.Name_Auswahl_107_004, Torvolio.CyGUI.Drawing.HAlignment.HAlign_CENTER)
 
             ' ##### Beschriftung großes Detail #####
             If Beschriftung Then

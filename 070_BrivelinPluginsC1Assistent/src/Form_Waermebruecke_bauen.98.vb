@@ -1,7 +1,7 @@
-Imports Brivelin.CyMath
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
-Imports Brivelin.PrilaZo
+Imports Torvolio.CyMath
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.PrilaZo
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

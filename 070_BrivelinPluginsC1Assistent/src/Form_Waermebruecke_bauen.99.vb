@@ -1,12 +1,12 @@
 Imports System.Windows.Forms
 Imports Microsoft.VisualBasic.Compatibility
-Imports Brivelin.CyAEC
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Drawing
+Imports Torvolio.CaltaRa
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CaltaRa.Materials
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

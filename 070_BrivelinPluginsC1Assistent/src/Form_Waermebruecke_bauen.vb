@@ -5,13 +5,13 @@ Imports System.Windows.Forms
 Imports Brivelin.AppCore
 
 
-Imports Brivelin.PrilaZo
+Imports Torvolio.PrilaZo
 Imports Brivelin.PsiTherm
-Imports Brivelin.CyMath
-Imports Brivelin.CyCore
-Imports Brivelin.CyGUI
-Imports Brivelin.CyAEC
-Imports Brivelin.CyAEC.Materials
+Imports Torvolio.CyMath
+Imports Torvolio.CyCore
+Imports Torvolio.CyGUI
+Imports Torvolio.CaltaRa
+Imports Torvolio.CaltaRa.Materials
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class Form_Waermebruecke_bauen
@@ -111,9 +111,9 @@ Partial Public Class Form_Waermebruecke_bauen
     ' --- Sonderfall: Materialauswahl nur für Eingabemaske ---
     '------------------------------------------------------------------------------------------------------
     'Dazu wird für jedes Bild eine User Material Selection benötigt
-    Private Auswahl_Material() As Brivelin.CyAEC.Materials.UserMaterialSelector       '* Auswahlfelder für die Materialauswahl:
-    Private Auswahl_Material_unsichtbar() As Brivelin.CyAEC.Materials.UserMaterialSelector       '* Um denn Aufbau des Materials festzulegen, da die Anzahl der Material in den verschiedenen Vorlagen verschieden ist.
-    Private Auswahl_unbenutztes_Material As Brivelin.CyAEC.Materials.UserMaterialSelector   '* Unbenutztes Material, um ggf.nicht benötigte Auswahlfelder zu verstecken.
+    Private Auswahl_Material() As Torvolio.CaltaRa.Materials.UserMaterialSelector       '* Auswahlfelder für die Materialauswahl:
+    Private Auswahl_Material_unsichtbar() As Torvolio.CaltaRa.Materials.UserMaterialSelector       '* Um denn Aufbau des Materials festzulegen, da die Anzahl der Material in den verschiedenen Vorlagen verschieden ist.
+    Private Auswahl_unbenutztes_Material As Torvolio.CaltaRa.Materials.UserMaterialSelector   '* Unbenutztes Material, um ggf.nicht benötigte Auswahlfelder zu verstecken.
     ''' <summary>
     ''' This array is Nothing until allocated, like the selector arrays above. In a newly sized
     ''' array, each element is also Nothing until a NumericUpDown is stored in it.

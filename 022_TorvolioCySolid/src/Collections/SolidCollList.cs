@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.Runtime.Serialization;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.SceneGraph;
 
 namespace Torvolio.CySolid.Collections
 {
@@ -76,6 +78,39 @@ namespace Torvolio.CySolid.Collections
 				if (solid != null)
 				{
 					solid.Rotate(center, axis, angle);
+				}
+			}
+		}
+
+		/// <summary>
+		/// The box around all solids of the list (empty for a list without solids); null entries
+		/// and solids without bounds are skipped.
+		/// </summary>
+		public IBounds GetBounds()
+		{
+			BoundingBox bounds = new BoundingBox();
+			foreach (Solid solid in this)
+			{
+				IBounds solidBounds = solid != null ? solid.GetBounds() : null;
+				if (solidBounds != null && !solidBounds.Empty)
+				{
+					bounds.AddBounds(solidBounds);
+				}
+			}
+			return bounds;
+		}
+
+		/// <summary>
+		/// Subtracts the clip solids from every solid of the list (see Solid.SubtractSolids);
+		/// null entries are skipped.
+		/// </summary>
+		public void SubtractSolids(SolidCollList clipSolids)
+		{
+			foreach (Solid solid in this)
+			{
+				if (solid != null)
+				{
+					solid.SubtractSolids(clipSolids);
 				}
 			}
 		}

@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using Torvolio.PrilaZo;
 
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Panels;
 
 using Infragistics.Win.Misc;
 

@@ -9,7 +9,7 @@ using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using TeighaX;
 namespace Torvolio.PlugIns.DxfImport.Entities
@@ -103,15 +103,15 @@ namespace Torvolio.PlugIns.DxfImport.Entities
         {
             // The arc is flattened to a polyline and projected along Z; there is no fill, but
             // later solid filling is allowed.
-            return new V2DPolygon(new Poly2(arc.Discretize(false, false), AxisType.Z), 
-                    HatchFillProperties.Empty, this.lineProps, V2DObjectBehaviorFlags.AllowToFillSolids);
+            return new V2DPolygon(new Poly2(arc.Discretize(false), AxisType.Z), 
+                    HatchFillProperties.Empty, this.lineProps, V2DObjectBehaviorFlags.Default);
         }
 
         public override void AddBounds(BBox2 boundingBox)
         {
             // Bounds come from the discretized points, so they follow the polyline rather than the
             // exact curve.
-            BBox3 bbox = arc.Discretize(false, false).GetBBox();
+            BBox3 bbox = arc.Discretize(false).GetBBox();
             boundingBox.AddBounds(bbox);
         }
 

@@ -3,7 +3,7 @@ using System.Runtime.Serialization;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using TeighaX;
 namespace Torvolio.PlugIns.DxfImport.Entities

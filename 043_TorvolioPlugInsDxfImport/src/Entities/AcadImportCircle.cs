@@ -7,7 +7,7 @@ using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using TeighaX;
 namespace Torvolio.PlugIns.DxfImport.Entities
@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             // Uses the older discretization routine, unlike the arc; the result is flattened along
             // Z with no fill.
             return new V2DPolygon(new Poly2(circle.DiscretizeOld(), AxisType.Z),
-                HatchFillProperties.Empty, this.lineProps, V2DObjectBehaviorFlags.AllowToFillSolids);
+                HatchFillProperties.Empty, this.lineProps, V2DObjectBehaviorFlags.Default);
         }
 
         /// <summary>

@@ -242,7 +242,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 			}
 			else if (this.arc != null)
 			{
-				poly3 = this.arc.Discretize(false, false);
+				poly3 = this.arc.Discretize(false);
 			}
 
 			// With neither shape set, or no points produced, no drawing object is made.
@@ -270,7 +270,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 			}
 			else if (this.arc != null)
 			{
-				poly3 = this.arc.Discretize(false, false);
+				poly3 = this.arc.Discretize(false);
 			}
 
 			// Polylines with two points or fewer add nothing to the bounds.

@@ -36,8 +36,8 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             : base(entity)
         {
             this.poly = new Poly3();
-            this.linePropsField = new LineProperties(LineStyle.Invalid);
-            this.fillPropsField = new HatchFillProperties(FillStyle.Invalid, Color.Black);
+            this.linePropsField = new LineProperties(LineStyle.Empty);
+            this.fillPropsField = new HatchFillProperties(FillStyle.Empty, Color.Black);
 
             try
             {
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             // callers must accept null.
             if (this.poly.Points.Count > 0)
             {
-                return new V2DPolygon(new Poly2(this.poly, AxisType.XYZ), this.fillPropsField, this.linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
+                return new V2DPolygon(new Poly2(this.poly, AxisType.Z), this.fillPropsField, this.linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
             }
             return null;
         }
@@ -194,7 +194,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                 throw new BaseArgumentException("Entity is not an 'IAcadHatch'.", "entity");
             }
             // Only a plain hatch with the normal island style gets a fill style. Others keep
-            // FillStyle.Invalid.
+            // FillStyle.Empty.
             if (acadHatch.HatchObjectType == AcHatchObjectType.acHatchObject && acadHatch.HatchStyle == AcHatchStyle.acHatchStyleNormal)
             {
                 switch (acadHatch.PatternName)
@@ -206,7 +206,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                         if (acadHatch.PatternAngle - Math.PI / 4.0 < 1E-05)
                         {
                             this.fillPropsField.HatchStyle = System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal;
-                            this.fillPropsField.FillStyle = FillStyle.Pattern;
+                            this.fillPropsField.FillStyle = FillStyle.Hatch;
                         }
                         break;
                     case "SOLID":
@@ -216,7 +216,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                         if (acadHatch.PatternAngle - Math.PI / 4.0 < 1E-05)
                         {
                             this.fillPropsField.HatchStyle = System.Drawing.Drawing2D.HatchStyle.BackwardDiagonal;
-                            this.fillPropsField.FillStyle = FillStyle.Pattern;
+                            this.fillPropsField.FillStyle = FillStyle.Hatch;
                         }
                         break;
                 }

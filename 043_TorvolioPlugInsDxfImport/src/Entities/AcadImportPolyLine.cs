@@ -2,7 +2,7 @@ using System;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Geo2D;
 
 using Torvolio.CyCore.Hatchures;

@@ -3,6 +3,7 @@ using System.Collections;
 using System.Windows.Forms;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
+using Torvolio.PrilaZo;
 
 namespace Torvolio.CyCore.Collections
 {
@@ -252,6 +253,29 @@ namespace Torvolio.CyCore.Collections
 				if (element != null) copy.items[i] = (BaseProperties)element.Clone();
 			}
 			return copy;
+		}
+
+		/// <summary>
+		/// Takes the values of the source's elements: an element of the same type at the same
+		/// index keeps its object and gets the values (CopyValuesTo), any other place gets a clone
+		/// of the source's element; elements beyond the source's count are removed.
+		/// </summary>
+		public void CopyValuesFrom(BasePropertiesCollList source)
+		{
+			if (source == null) throw new BaseArgumentNullException("source");
+			if (ReferenceEquals(source, this)) return;
+			for (int i = 0; i < source.count; i++)
+			{
+				BaseProperties sourceProps = source.items[i];
+				if (i < this.count && this.items[i] != null && sourceProps != null && this.items[i].GetType() == sourceProps.GetType())
+					sourceProps.CopyValuesTo(this.items[i]);
+				else if (i < this.count)
+					this[i] = sourceProps != null ? (BaseProperties)sourceProps.Clone() : null;
+				else
+					this.Add(sourceProps != null ? (BaseProperties)sourceProps.Clone() : null);
+			}
+			while (this.count > source.count)
+				this.RemoveAt(this.count - 1);
 		}
 
 		public static BasePropertiesCollList ReadOnly(BasePropertiesCollList collection)

@@ -101,6 +101,23 @@ namespace Torvolio.CyCore.Grids
 			this.indexY = indexY;
 		}
 
+		/// <summary>
+		/// Takes size, place, indices and state of the source field.
+		/// </summary>
+		public virtual void CopyValuesFrom(BaseGridField source)
+		{
+			if (source == null || source == this)
+			{
+				return;
+			}
+			this.width = source.width;
+			this.height = source.height;
+			this.center = new Vector3(source.center);
+			this.indexX = source.indexX;
+			this.indexY = source.indexY;
+			this.state = source.state;
+		}
+
 		public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			info.AddValue("Width", this.width);

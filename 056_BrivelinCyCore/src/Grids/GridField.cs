@@ -118,6 +118,35 @@ namespace Torvolio.CyCore.Grids
 		}
 
 		/// <summary>
+		/// The largest of the surfaces that openings leave; without surfaces the field's own
+		/// rectangle (Width by Height around Center, in the grid's xy plane).
+		/// </summary>
+		public Poly2Ex MainSurface
+		{
+			get
+			{
+				Poly2Ex main = null;
+				foreach (Poly2Ex surface in this.surfaces)
+				{
+					if (main == null || surface.Area > main.Area)
+					{
+						main = surface;
+					}
+				}
+				if (main != null)
+				{
+					return main;
+				}
+				Poly2 rect = new Poly2(4, true);
+				rect.Points.Add(new Vector2(Center.x - 0.5 * Width, Center.y - 0.5 * Height));
+				rect.Points.Add(new Vector2(Center.x + 0.5 * Width, Center.y - 0.5 * Height));
+				rect.Points.Add(new Vector2(Center.x + 0.5 * Width, Center.y + 0.5 * Height));
+				rect.Points.Add(new Vector2(Center.x - 0.5 * Width, Center.y + 0.5 * Height));
+				return new Poly2Ex(rect);
+			}
+		}
+
+		/// <summary>
 		/// The index of the field's material in the grid's materials.
 		/// </summary>
 		public int MaterialId
@@ -189,6 +218,20 @@ namespace Torvolio.CyCore.Grids
 			{
 				source.CopyValuesTo(this);
 			}
+		}
+
+		/// <summary>
+		/// A GridField source gives all its values, any other field its size, place and state.
+		/// </summary>
+		public override void CopyValuesFrom(BaseGridField source)
+		{
+			GridField field = source as GridField;
+			if (field != null)
+			{
+				this.CopyValuesFrom(field);
+				return;
+			}
+			base.CopyValuesFrom(source);
 		}
 
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)

@@ -17,6 +17,7 @@ namespace Torvolio.CyCore.Text
 		private TextData textData;
 		private string text;
 		private double angle;
+		private TextType textType;
 
 		public TextProperties(Type baseObjectType)
 			: this(baseObjectType, 0)
@@ -31,12 +32,22 @@ namespace Torvolio.CyCore.Text
 			this.angle = 0.0;
 		}
 
+		/// <summary>
+		/// Properties of a text drawn in the plan (2D) or standing in the model (3D).
+		/// </summary>
+		public TextProperties(Type baseObjectType, TextType textType)
+			: this(baseObjectType, 0)
+		{
+			this.textType = textType;
+		}
+
 		public TextProperties(TextProperties source)
 			: base(source)
 		{
 			this.textData = new TextData(source.textData);
 			this.text = source.text;
 			this.angle = source.angle;
+			this.textType = source.textType;
 		}
 
 		protected TextProperties(SerializationInfo info, StreamingContext context)
@@ -45,6 +56,7 @@ namespace Torvolio.CyCore.Text
 			this.textData = (TextData)info.GetValue("TextData", typeof(TextData));
 			this.text = info.GetString("Text");
 			this.angle = info.GetDouble("Angle");
+			this.textType = (TextType)info.GetInt32("TextType");
 		}
 
 		/// <summary>
@@ -69,6 +81,15 @@ namespace Torvolio.CyCore.Text
 		{
 			get { return this.angle; }
 			set { this.angle = value; }
+		}
+
+		/// <summary>
+		/// Whether the text is drawn in the plan or stands in the model.
+		/// </summary>
+		public TextType TextType
+		{
+			get { return this.textType; }
+			set { this.textType = value; }
 		}
 
 		/// <summary>
@@ -180,6 +201,7 @@ namespace Torvolio.CyCore.Text
 				target.textData = new TextData(this.textData);
 				target.text = this.text;
 				target.angle = this.angle;
+				target.textType = this.textType;
 			}
 		}
 
@@ -194,6 +216,7 @@ namespace Torvolio.CyCore.Text
 			info.AddValue("TextData", this.textData);
 			info.AddValue("Text", this.text);
 			info.AddValue("Angle", this.angle);
+			info.AddValue("TextType", (int)this.textType);
 		}
 	}
 }

@@ -1122,8 +1122,9 @@ namespace Torvolio.CyCore.V2D
 						float dX = dcOffset.X - bitmapRect.Left;
 						float dY = dcOffset.Y - bitmapRect.Top;
 						// DAngle is in radians, and GDI+ rotation takes degrees. The sign is
-						// flipped because device y points down. For example, π/4 gives -45.
-						float angle = (float)( -cHatchDesign.DAngle * 180 / System.Math.PI );
+						// flipped because device y points down. For example, π/4 gives -45. The
+						// fill's own Rotation turns every design further.
+						float angle = (float)( -(cHatchDesign.DAngle + this.fillProperties.Rotation) * 180 / System.Math.PI );
 						// The transform is reset for each design, so rotations and translations
 						// from the previous design do not add up.
 						g.Transform = new Matrix();

@@ -56,6 +56,16 @@ namespace Torvolio.CyMath.Geo3D
     /// <summary>
     /// Copy ctor.
     /// </summary>
+    /// <summary>
+    /// The 2D polygon's contours in the xy plane (z = 0).
+    /// </summary>
+    public Poly3Ex(Torvolio.CyMath.Geo2D.Poly2Ex poly)
+      : this(poly.ContourCount)
+    {
+      foreach (Torvolio.CyMath.Geo2D.Poly2 p in poly.Contours)
+        this.AddContour(new Poly3(p, 0.0));
+    }
+
     public Poly3Ex(Poly3Ex poly)
     {
       if (poly == null)

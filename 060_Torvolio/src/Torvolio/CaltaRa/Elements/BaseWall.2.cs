@@ -51,7 +51,7 @@ namespace Torvolio.CaltaRa.Elements
                 // The label is the centre line length rounded to two decimals; it is measured only
                 // to size the arrow, e.g. 3.14159 gives "3.14".
                 string text = Torvolio.CyMath.Util.Round(centerLine.Length, 2).ToString("0.00");
-                Graphics graphics = viewMap.ViewControl.CreateGraphics();
+                Graphics graphics = viewMap.ViewForm.CreateGraphics();
                 V2DText.GetTextBoxDIN(graphics, font, text, ref boxHeight, ref boxWidth, false);
                 double arrowLength = arrowSize;
                 // On a short wall the arrow is shortened so it and the text box still fit on the
@@ -235,8 +235,8 @@ namespace Torvolio.CaltaRa.Elements
                         {
                             bool endForward = endWall != null && !new Line2(endWall.CenterLine).GetDirection().IsNegative();
                             bool beginningSide = IsMeasureSideSelected(beginningWall, true, new Line2(beginningWall.CenterLine).GetDirection().IsNegative(), endForward);
-                            Line2 beginningLine = bqd(beginningWall, beginningSide);
-                            Line2 beginningOtherLine = bqd(beginningWall, !beginningSide);
+                            Line2 beginningLine = GetWallOverlapLimits_Reverse(beginningWall, beginningSide);
+                            Line2 beginningOtherLine = GetWallOverlapLimits_Reverse(beginningWall, !beginningSide);
                             // Measure lines are shifted 0.2 off the neighbour; the sign follows
                             // this wall's direction so the beginning and end lines move to
                             // opposite sides.
@@ -267,8 +267,8 @@ namespace Torvolio.CaltaRa.Elements
                             {
                                 bool beginningForward = beginningWall != null && !new Line2(beginningWall.CenterLine).GetDirection().IsNegative();
                                 bool endSide = IsMeasureSideSelected(endWall, false, beginningForward, !new Line2(endWall.CenterLine).GetDirection().IsNegative());
-                                Line2 endLine = bqd(endWall, endSide);
-                                Line2 endOtherLine = bqd(endWall, !endSide);
+                                Line2 endLine = GetWallOverlapLimits_Reverse(endWall, endSide);
+                                Line2 endOtherLine = GetWallOverlapLimits_Reverse(endWall, !endSide);
                                 double endOffset = 0.2 * (wallLine.GetDirection().IsNegative() ? 1 : -1);
                                 if (endLine.Slope > 1e-05)
                                 {
@@ -498,7 +498,7 @@ namespace Torvolio.CaltaRa.Elements
                                 // parallel wall gets the distance from the ray start to the hit.
                                 if (!wallLine.GetDirection().Normalized().NearEqual(firstWallLine.GetDirection().Normalized(), DefaultOpeningExtrudeFaces) && !wallLine.GetDirection().Normalized().NearEqual(-firstWallLine.GetDirection().Normalized(), DefaultOpeningExtrudeFaces))
                                 {
-                                    Line2[] firstWallLines = bqc(firstWall, false, 0d, true);
+                                    Line2[] firstWallLines = GetWallOverlapLimits(firstWall, false, 0d, true);
                                     if (firstWallLines[0] != null)
                                     {
                                         KeyValuePair<ButtonAction, Line2> lineTag = new KeyValuePair<ButtonAction, Line2>(ButtonAction.Click, firstWallLines[0]);
@@ -523,7 +523,7 @@ namespace Torvolio.CaltaRa.Elements
                                 Line2 secondWallLine = new Line2(secondWall.centerLine);
                                 if (!wallLine.GetDirection().Normalized().NearEqual(secondWallLine.GetDirection().Normalized(), DefaultOpeningExtrudeFaces) && !wallLine.GetDirection().Normalized().NearEqual(-secondWallLine.GetDirection().Normalized(), DefaultOpeningExtrudeFaces))
                                 {
-                                    Line2[] secondWallLines = bqc(secondWall, false, 0d, true);
+                                    Line2[] secondWallLines = GetWallOverlapLimits(secondWall, false, 0d, true);
                                     if (secondWallLines[1] != null)
                                     {
                                         KeyValuePair<ButtonAction, Line2> lineTag = new KeyValuePair<ButtonAction, Line2>(ButtonAction.Click, secondWallLines[1]);

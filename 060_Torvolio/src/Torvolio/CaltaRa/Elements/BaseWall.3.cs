@@ -561,7 +561,7 @@ namespace Torvolio.CaltaRa.Elements
 		/// points are taken unchanged, and no solid geometry is built.
 		/// </summary>
 		internal BaseWall(Vector3 p1, Vector3 p2, double ll, double ul, BaseWallProperties wallProps,
-			BaseLayoutProperties wallLayoutProps) : base(null)
+			BaseLayoutProperties wallLayoutProps) : base((Document)null)
 		{
 			objectProps.Add(wallProps);
 			objectProps.Add(wallLayoutProps);
@@ -855,7 +855,7 @@ namespace Torvolio.CaltaRa.Elements
 			get{
 				// The hull solid is built on first access.
 				if( bpi == null )
-					ConstructHullSolid();
+					ConstructVisuSolid();
 				return bpi;
 			}
 		}

@@ -335,7 +335,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 					if(room!=null)
 					{
 						room.Floor.Document.ViewManRemove(room.Floor);
-						room.Floor.AdjustContourToOpenings(true);
+						room.Floor.AdjustContourToOpenings(true, null);
 						room.Floor.Document.ViewManInsert(room.Floor);
 					}
 				}
@@ -367,7 +367,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 		  CyMath.Vector3 p= theOpening.Transformation.ExtractTranslate();
 
 		  CyMath.Vector2 p1=new CyMath.Vector2(p);
-		  CyMath.Vector2 thePNormal = theOpening.RefNormal;
+		  CyMath.Vector3 thePNormal = theOpening.RefNormal;
 		  // The opening's origin is probed along its normal by the wall thickness in both
 		  // directions to find which face material it crosses.
 		  CyMath.Vector2 p2=new CyMath.Vector2(p + thePNormal * props.Thickness);
@@ -435,7 +435,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 
 		private void ConstructAnchorPoints()
 		{
-			bpg.Clear();
+			anchorPoints.Clear();
 			double zLevel = transformation.Matrix.Origin.z;
 			double height = Height;
 			int rotate = bpr;
@@ -444,7 +444,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			{
 				// rotate wraps from 3 back to 0, so the corner order assumes a four-point outline
 				// starting at corner bpr. For example, bpr = 2 adds corners 2, 3, 0, 1.
-				bpg.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate], zLevel) );
+				anchorPoints.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate], zLevel) );
 				rotate++;
 				if(rotate>3) rotate=0;
 			}
@@ -452,43 +452,43 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			rotate = bpr;
 			for (int i=0; i<topViewEdgesIntersected.PointCount; i++)
 			{
-				bpg.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate], zLevel+height) );
+				anchorPoints.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate], zLevel+height) );
 				rotate++;
 				if(rotate>3) rotate=0;
 			}
 		
-			// The layout of bpg is fixed, because later points read earlier ones by index. Indices
+			// The layout of anchorPoints is fixed, because later points read earlier ones by index. Indices
 			// 0–3 are the bottom corners and 4–7 the top corners. 8–9 are the centre-line ends at
 			// the bottom and 10–11 the same ends at the top. Then come the bottom and top
 			// midpoints of two opposite edges, and last the corner midpoints half way up.
-			bpg.Add( new CyMath.Vector3(centerLine.p1.x, centerLine.p1.y, zLevel) );
-			bpg.Add( new CyMath.Vector3(centerLine.p2.x, centerLine.p2.y, zLevel) );
+			anchorPoints.Add( new CyMath.Vector3(centerLine.p1.x, centerLine.p1.y, zLevel) );
+			anchorPoints.Add( new CyMath.Vector3(centerLine.p2.x, centerLine.p2.y, zLevel) );
 
-			bpg.Add( new CyMath.Vector3(centerLine.p1.x, centerLine.p1.y, zLevel+height) );
-			bpg.Add( new CyMath.Vector3(centerLine.p2.x, centerLine.p2.y, zLevel+height) );
+			anchorPoints.Add( new CyMath.Vector3(centerLine.p1.x, centerLine.p1.y, zLevel+height) );
+			anchorPoints.Add( new CyMath.Vector3(centerLine.p2.x, centerLine.p2.y, zLevel+height) );
 
 			rotate = bpr;
-			bpg.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel) );
-			bpg.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel+height) );
+			anchorPoints.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel) );
+			anchorPoints.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel+height) );
 			// Adding two steps to rotate moves to the edge opposite the first one. For example,
 			// bpr = 1 uses edges 1–2 and 3–0, where 4 wraps to 0.
 			rotate += 2;
 			if( rotate>=4 )	
 				rotate = 0;
-			bpg.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel) );
-			bpg.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel+height) );
+			anchorPoints.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel) );
+			anchorPoints.Add( new CyMath.Vector3(topViewEdgesIntersected[rotate].MidPoint(topViewEdgesIntersected[rotate+1]), zLevel+height) );
 		
 			// Each bottom corner is paired with the top corner four entries later, which gives the
 			// point at half the wall height.
-			bpg.Add(bpg[0].MidPoint(bpg[4]));
-			bpg.Add(bpg[1].MidPoint(bpg[5]));
-			bpg.Add(bpg[2].MidPoint(bpg[6]));
-			bpg.Add(bpg[3].MidPoint(bpg[7]));
+			anchorPoints.Add(anchorPoints[0].MidPoint(anchorPoints[4]));
+			anchorPoints.Add(anchorPoints[1].MidPoint(anchorPoints[5]));
+			anchorPoints.Add(anchorPoints[2].MidPoint(anchorPoints[6]));
+			anchorPoints.Add(anchorPoints[3].MidPoint(anchorPoints[7]));
 		}
 
 		private void CalculateMeasurementLines()
 		{
-			bph.Clear();
+			measureIntersectionLines.Clear();
 			double zLevel = transformation.Matrix.Origin.z;
 			double height = Height;
 
@@ -501,7 +501,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 					continue;
 				CyMath.Vector3 begin = new CyMath.Vector3(side.Segments[0].p1, zLevel);
 				CyMath.Vector3 end =  new CyMath.Vector3(side.Segments[side.Segments.Count-1].p2, zLevel);
-				bph.Add( new CyMath.Geo3D.Line3(begin, end ) );
+				measureIntersectionLines.Add( new CyMath.Geo3D.Line3(begin, end ) );
 			}
 
 			foreach(CaltaRa.Elements.Wall.WallSide side in wallSides)
@@ -510,14 +510,14 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 					continue;
 				CyMath.Vector3 begin = new CyMath.Vector3(side.Segments[0].p1, zLevel+height);
 				CyMath.Vector3 end =  new CyMath.Vector3(side.Segments[side.Segments.Count-1].p2, zLevel+height);
-				bph.Add( new CyMath.Geo3D.Line3(begin, end ) );
+				measureIntersectionLines.Add( new CyMath.Geo3D.Line3(begin, end ) );
 			}
 
 			for (int i=0; i<topViewEdgesIntersected.PointCount; i++)
 			{
 				CyMath.Vector3 begin = new CyMath.Vector3(topViewEdgesIntersected[i], zLevel);
 				CyMath.Vector3 end = new CyMath.Vector3(topViewEdgesIntersected[i], zLevel+height);
-				bph.Add( new CyMath.Geo3D.Line3(begin, end ) );
+				measureIntersectionLines.Add( new CyMath.Geo3D.Line3(begin, end ) );
 			}
 		}
 
@@ -673,7 +673,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			{
 				for(int t = 0; t<wallSides[s].Segments.Count; t++)
 				{
-					if(ln.NearEqual(wallSides[s].Segments[t], true))
+					if(ln.NearEqual(wallSides[s].Segments[t]) || ln.NearEqual(new CyMath.Geo2D.Line2(wallSides[s].Segments[t].p2, wallSides[s].Segments[t].p1)))
 					{
 						return wallSides[s].Segments[t];
 					}
@@ -691,12 +691,12 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 				// within 0.001, and then returns true. Callers loop to insert further points.
 				if( lns[i].OnLineSegmentEx(ln.p1, false, 0.001) )
 				{
-					pl.InsertPoint(pl.Points.IndexOf(lns[i].p1, true)+1, ln.p1);
+					pl.InsertPoint(pl.Points.FindIndex(point => point.NearEqual(lns[i].p1))+1, ln.p1);
 					return true;
 				}
 				if( lns[i].OnLineSegmentEx(ln.p2, false, 0.001) )
 				{
-					pl.InsertPoint(pl.Points.IndexOf(lns[i].p1, true)+1, ln.p2);
+					pl.InsertPoint(pl.Points.FindIndex(point => point.NearEqual(lns[i].p1))+1, ln.p2);
 					return true;
 				}
 			}
@@ -774,8 +774,8 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
                         if (curSeg.p1.NearEqual(curSeg.p2))
                             continue;
 
-                        int ind1 = pl.Points.IndexOf(curSeg.p1, true);
-                        int ind2 = pl.Points.IndexOf(curSeg.p2, true);
+                        int ind1 = pl.Points.FindIndex(point => point.NearEqual(curSeg.p1));
+                        int ind2 = pl.Points.FindIndex(point => point.NearEqual(curSeg.p2));
 
 
 
@@ -794,8 +794,8 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
                             int curInd = ind2 >= 0 ? ind2 : ind1;
                             CyMath.Vector2 vect = ind2 >= 0 ? curSeg.p1 : curSeg.p2;
 
-                            CyMath.Geo2D.Line2 line1 = pl.GetEdge(curInd, true);
-                            CyMath.Geo2D.Line2 line3 = pl.GetEdge(curInd, false);
+                            CyMath.Geo2D.Line2 line1 = (pl.Closed || curInd > 0) ? pl.GetEdge((curInd + pl.PointCount - 1) % pl.PointCount) : null;
+                            CyMath.Geo2D.Line2 line3 = curInd < pl.EdgeCount ? pl.GetEdge(curInd) : null;
 
                             if (line1 == null || line3 == null)
                                 continue;

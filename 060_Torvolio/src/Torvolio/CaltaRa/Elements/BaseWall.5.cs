@@ -141,10 +141,10 @@ namespace Torvolio.CaltaRa.Elements
 
           if (lir.Hit)
             n = lir.IntersectionPoint;
-          Poly2 p2 = GetWallLayerPoly(i, current, next, layoutLocation);
+          Poly2 p2 = MakeOffsetFromLayerOutofCenterLine(i, current, next, layoutLocation);
           if (p2 != null)
           {
-            Poly2List cutList = GetCutList(p2);
+            Poly2List cutList = GetFinalSlices(p2);
             HatchFillProperties fill = null;
             // When the layer is split by cut-outs, the pieces are drawn without an outline so that
             // no borders show along the cut edges.

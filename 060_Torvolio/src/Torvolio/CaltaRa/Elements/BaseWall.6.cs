@@ -840,10 +840,10 @@ namespace Torvolio.CaltaRa.Elements
       // layer 0.
       if( layout.Layers.Count == 1 )
       {
-        bqo( new Poly2( innerPoly ), 0 );
+        CalculateWallLayerSolid( new Poly2( innerPoly ), 0 );
         return;
       }
-      bqo( poly, layerIndex );
+      CalculateWallLayerSolid( poly, layerIndex );
     }
 
     /// <summary>

@@ -277,8 +277,8 @@ namespace Torvolio.CaltaRa.Elements
 			BuildTopViewEdges();
 			BuildTopViewEdgesIntersected();
 			BuildWallSides();
-			Mg();
-			MF();
+			ConstructAnchorPoints();
+			CalculateMeasurementLines();
 			if (buildSolids)
 			{
 				ConstructSolidGeometry();
@@ -288,8 +288,8 @@ namespace Torvolio.CaltaRa.Elements
 		public void Rebuild(bool fireChangedEvent, bool isDeserialized = false)
 		{
 			ConstructSolidGeometry();
-			Mg();
-			MF();
+			ConstructAnchorPoints();
+			CalculateMeasurementLines();
 			if (!isDeserialized)
 			{
 				foreach (IAdditionalWallProperty additionalWallProperty in Properties.OfType<IAdditionalWallProperty>()
@@ -387,7 +387,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				for (int i = 0; i < layoutProps.Layers.Count; i++)
 				{
-					Poly2 layer = bqr(i, start, end, layoutLocation);
+					Poly2 layer = MakeOffsetFromLayerOutofCenterLine(i, start, end, layoutLocation);
 					if (layer != null)
 					{
 						BuildSolid(layer, i);
@@ -408,14 +408,14 @@ namespace Torvolio.CaltaRa.Elements
 					if (baseOpening.OpeningSolid != null && baseOpening.Foil != null)
 					{
 						Document.ViewManRemove(baseOpening, false);
-						bqh(baseOpening);
+						ManageOpeningHolding(baseOpening);
 						baseOpening.ConstructSolidGeometry();
 						Document.ViewManInsert(baseOpening, false);
 					}
 				}
 			}
 			CutOutOpenings();
-			bqe();
+			ConstructVisuSolid();
 		}
 		public void AddWallSideLine(WallSideNumInput wallside, bool withUpdate)
 		{
@@ -689,8 +689,8 @@ namespace Torvolio.CaltaRa.Elements
 			if (ownProperties == null) {
 				return;
 			}
-			bqz(ownProperties);
-			bra(ownProperties);
+			UpdatePanelingThicknessList(ownProperties);
+			UpdateWallFaceLineProps(ownProperties);
 			this.segmentMatIDs.ReassignInnerMatIDs(this);
 			foreach (WallSide ws in this.wallSides) {
 				foreach (WallSegment ws2 in ws.Segments) {
@@ -737,14 +737,14 @@ namespace Torvolio.CaltaRa.Elements
 								AECMaterial material = null;
 								if (wall == null) {
 									material = ownProperties.Materials[num] as AECMaterial;
-									ws2.MatID = brd(ownProperties, material);
+									ws2.MatID = CreateMaterialCopyWithNewMaterialIndex(ownProperties, material);
 								}
 								// Guards the index, because the neighbour's material list may be
 								// shorter than the ID found.
 								if (wall != null && num < wall.Props.Materials.Count) {
 									material = wall.Props.Materials[num] as AECMaterial;
 									if (material != null) {
-										ws2.MatID = brd(ownProperties, material);
+										ws2.MatID = CreateMaterialCopyWithNewMaterialIndex(ownProperties, material);
 									}
 								}
 							}
@@ -754,8 +754,8 @@ namespace Torvolio.CaltaRa.Elements
 					}
 				}
 			}
-			brf(ownProperties);
-			brb();
+			RemoveUnusedMaterials(ownProperties);
+			CollectMaterialIDs();
 		}
 
 		public void ReconstructInnerMatIDs() {
@@ -784,7 +784,7 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			// brd's result is applied only if it is above lateralMatID, which marks a separate
 			// inner material; otherwise the segment is left as it is.
-			int num = brd(wallProps, wallProps.Materials[this.lateralMatID] as AECMaterial);
+			int num = CreateMaterialCopyWithNewMaterialIndex(wallProps, wallProps.Materials[this.lateralMatID] as AECMaterial);
 			if (num > this.lateralMatID)
 			{
 				wallSegment.MatID = num;
@@ -860,7 +860,7 @@ namespace Torvolio.CaltaRa.Elements
 				// A material dropped on the wall applies to the segment under the drop point and
 				// to every segment linked to it through Next, which can lie on neighbouring walls.
 				// Holding Ctrl and dormer walls are both excluded.
-				WallSegment segment = bqj(new Vector2(droppedMaterial.dropPoint));
+				WallSegment segment = FindSegmentByCoords(new Vector2(droppedMaterial.dropPoint));
 				if (segment == null)
 				{
 					return;
@@ -913,11 +913,11 @@ namespace Torvolio.CaltaRa.Elements
 						{
 							affectedObjects.Add(wall);
 						}
-						wall.brg(oldMaterial, droppedMaterial.materialDropped, ws.MatID,
+						wall.CopyMaterialCopyValues(oldMaterial, droppedMaterial.materialDropped, ws.MatID,
 							droppedMaterial.newTextureTransform);
 						if (droppedMaterial.newTextureTransform == null)
 						{
-							wall.brh(this, ws.MatID);
+							wall.CopySingleMaterialTransform(this, ws.MatID);
 						}
 					}
 					// Each affected wall is redrawn once, after all of its segments have been
@@ -945,7 +945,7 @@ namespace Torvolio.CaltaRa.Elements
 			base.OnApplyingData(eventArgs);
 			// Takes a snapshot of the layout before the dialog data is applied.
 			layoutProperties = new BaseLayoutProperties(LayoutProps);
-			if (!bro(eventArgs.DataObjects))
+			if (!HasPropertiesChanged(eventArgs.DataObjects))
 			{
 				eventArgs.Cancel = true;
 				return;

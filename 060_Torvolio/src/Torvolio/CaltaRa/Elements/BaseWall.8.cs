@@ -88,8 +88,8 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
                 // Reset and both rebuilds must follow the length update, because the primal and
                 // solid geometry are derived from the center line and the length.
                 Reset();
-                RebuildPrimalGeometry();
-                RebuildSolidGeometry();
+                BuildPrimalGeometry(false);
+                ConstructSolidGeometry();
                 break;
             }
         }
@@ -478,7 +478,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         // to the wall.
         if (childElement is BaseOpening opening)
         {
-            AdjustOpeningToWall(opening);
+            ManageOpeningHolding(opening);
         }
 
         int index = base.AddChildElement(childElement, undoRedo);
@@ -506,7 +506,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         {
             // The cut-out is removed after the base removal, and this wall is intersected again so
             // that its joins close over the gap.
-            RemoveOpeningCutOut(childElement, true, true);
+            RealignOpenings(childElement, true, true);
             AECManager.UpdateOneWall(this, true);
             FireBaseObjectModifiedEvent(BaseObjectEventDescription.None, childElement, true);
         }
@@ -856,7 +856,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     public override void GetObjectData(SerializationInfo info, StreamingContext context)
     {
         // The version is stamped before the base class writes, so the base data carries version 3.
-        ObjectVersion = 3u;
+        ObjectVersion = 3;
         base.GetObjectData(info, context);
 
         info.AddValue("IntersectWithInserted", intersectWithInserted);
@@ -871,7 +871,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         info.AddValue("LateralMatID", lateralMatID);
         // The inner material IDs are refreshed right before they are written, so they match the
         // current materials.
-        FillInnerMaterialIDs();
+        CollectStackMaterialIDs();
         info.AddValue("InnerMatIDs", bpe);
 
         // The plan outlines are written only when saving as a group. Otherwise they are rebuilt
@@ -902,7 +902,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         {
             // Previous versions were not able to serialize the materials
             // accordingly so references were just made through id's.
-            FillSegmentMaterialIDs();
+            CollectMaterialIDs();
             info.AddValue("SegmentMatIDs", segmentMatIDs);
         }
 
@@ -1105,7 +1105,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         {
             // The wall is mirrored about its own midpoint along its direction, which swaps start
             // and end. This is how the wall direction is reversed.
-            Document.MirrorObject(this, centerLine.p1.MidPoint(centerLine.p2), direction, direction);
+            Document.MirrorObject(this, centerLine.p1.MidPoint(centerLine.p2), direction, true);
         }
         finally
         {
@@ -1312,7 +1312,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     {
         // The primal geometry is rebuilt before the base finalization, and every opening is cut
         // again afterwards, so the openings stay cut out of the rebuilt wall.
-        BuildPrimalGeometry();
+        BuildPrimalGeometry(false);
         base.FinalizeGroupDissolving(move);
 
         foreach (BaseOpening opening in Openings)

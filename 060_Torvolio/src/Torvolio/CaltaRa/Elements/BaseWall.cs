@@ -75,9 +75,6 @@ namespace Torvolio.CaltaRa.Elements
 		private double[] prevLineSpacings;
 		// the inner material ids of the wall (serialized as InnerMatIDs)
 		private ArrayList bpe;
-		// the anchor points (bottom and top corners, centre-line ends, midpoints) and the measure intersection lines
-		private Vector3List bpg = new Vector3List();
-		private Line3List bph = new Line3List();
 		// the hull solid of the wall (ConstructHullSolid)
 		private Solid bpi;
 		// the segment picked on a wall side (the only selectable one while set)
@@ -144,7 +141,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				// Computed once here, but only the finished-wall branch uses it. The erase
 				// polygons are inserted before the edges they clip.
-				Poly2List mutatorErasePolies=GetUpperMutatorErasePolies();
+				Poly2List mutatorErasePolies=GetInnerOpeningOverLaps();
 				// The centre line is checked on its own, separately from Length, so a collapsed
 				// axis adds no zero-length, measurable segment.
 				if(!Util.NearZero(centerLine.p1.GetDistanceTo(centerLine.p2)))
@@ -199,13 +196,13 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				else
 				{
-					InsertMutatorErasePolysTopView(viewMan, mutatorErasePolies);
-					InsertAccumulatedWallEdges(viewMan, mutatorErasePolies);
+					ShowLayout(viewMan, mutatorErasePolies);
+					DrawWallSides(viewMan, mutatorErasePolies);
 				}
 				// Handles are added only for a selected wall.
 				if(IsSelected)
-					InsertAreaTopviewVisibleHandles(viewMan);
-				InsertBarcodeBottomLeftTopView(viewMan);
+					InsertMeasureButtons(viewMan);
+				DrawMiddleWallSegment(viewMan);
 			}
 			if(viewMan is ViewManSection)
 			{

@@ -323,6 +323,26 @@ namespace Torvolio.CyGUI.Drawing
 			}
 		}
 
+		/// <summary>
+		/// Turn of the fill pattern in radians (e.g. a wall's hatch follows the wall direction):
+		/// custom hatches turn by it, a texture only when it is a symbol drawn as hatching
+		/// (SymbolAsHatchure). Not saved: the owner sets it when it draws.
+		/// </summary>
+		public double Rotation
+		{
+			get { return this.rotation; }
+			set { this.rotation = value; }
+		}
+
+		/// <summary>
+		/// True when the texture image is a symbol used as hatching, which turns with Rotation.
+		/// </summary>
+		public bool SymbolAsHatchure
+		{
+			get { return this.symbolAsHatchure; }
+			set { this.symbolAsHatchure = value; }
+		}
+
 		#endregion
 		#region Methods
 
@@ -366,6 +386,8 @@ namespace Torvolio.CyGUI.Drawing
 					TextureBrush texBrush = new TextureBrush(Image, WrapMode);
 					if (Transform != null)
 						texBrush.Transform = Transform;
+					if (this.symbolAsHatchure && this.rotation != 0.0)
+						texBrush.RotateTransform ((float) (-this.rotation * 180.0 / Math.PI), MatrixOrder.Append);
 					return texBrush;
 				case FillStyle.Hatch:
 					// The hatch background and the gradient end colour go through DrawBackColor,
@@ -1038,6 +1060,8 @@ namespace Torvolio.CyGUI.Drawing
 			dest.gradientMode = this.gradientMode;
 			dest.fillImage = this.fillImage;
 			dest.transparency = this.transparency;
+			dest.rotation = this.rotation;
+			dest.symbolAsHatchure = this.symbolAsHatchure;
 			if (this.cHatch == null)
 				dest.cHatch = null;
 			else if (dest.cHatch == null)
@@ -1069,6 +1093,8 @@ namespace Torvolio.CyGUI.Drawing
 		private Image image;
 		private ICachedImage cachedImage;
 		private Matrix transform;
+		private double rotation;
+		private bool symbolAsHatchure;
 		private WrapMode wrapMode;
 		private LinearGradientMode gradientMode;
 		private bool fillImage;

@@ -2,13 +2,13 @@ Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
 Imports Brivelin.Tools.CyC1.CyC1
-Imports Brivelin.CyCore
-Imports Brivelin.CyCore.PlugIn
-Imports Brivelin.CyGUI
-Imports Brivelin.CyGUI.Controls
-Imports Brivelin.CyPlugIn
-Imports Brivelin.PrilaZo
-Imports Brivelin.PrilaZo.Configuration
+Imports Torvolio.CyCore
+Imports Torvolio.CyCore.PlugIn
+Imports Torvolio.CyGUI
+Imports Torvolio.CyGUI.Controls
+Imports Torvolio.CyPlugIn
+Imports Torvolio.PrilaZo
+Imports Torvolio.PrilaZo.Configuration
 Imports Brivelin.Tools
 
 Namespace Brivelin.Plugins.Projektverwaltung

@@ -2117,7 +2117,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         Matrix34 matrix = ncPage.matrix;
                         bool flag = refNode.BeamIsPointOnBegin(m);
                         
-                        ParaSawConvexProfile profile = new ParaSawConvexProfile();
+                        CncSaws.ParaSawConvexProfile profile = new CncSaws.ParaSawConvexProfile();
                         // The depth, radius and back cut scale with beam height. Example: sizeZ
                         // 0.24 gives depth 0.03 and radius 0.24 − 0.12 = 0.12.
                         if (ncPage.sizeZ > 0.22)

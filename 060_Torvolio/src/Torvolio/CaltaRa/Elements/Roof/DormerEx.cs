@@ -38,10 +38,10 @@ namespace Torvolio.CaltaRa.Elements.Roof
         protected DormerBaseProperties dormerProps;
 
         /// <summary>List of properties for dormer's cheeks (wall carpet).</summary>
-        private readonly BasePropertiesCollList props1 = new BasePropertiesCollList(null, 3);
+        private readonly BasePropertiesCollList props1 = new BasePropertiesCollList(3);
 
         /// <summary>List of properties for dormer's cheeks' layout.</summary>
-        private readonly BasePropertiesCollList props2 = new BasePropertiesCollList(null, 3);
+        private readonly BasePropertiesCollList props2 = new BasePropertiesCollList(3);
 
         /// <summary>Dormer type</summary>
         protected eDormerTypes mType = eDormerTypes.Gable;
@@ -289,7 +289,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
             BaseDormer cursorDormer = this.NewDormer(refPointVect, pickedSection, collProp, true);
 
             CyRoofStyle roof = new CyRoofStyle();
-            Roof.BaseRoof bRoof = cursorDormer.ParentRoofTemporary;
+            BaseRoof bRoof = cursorDormer.ParentRoofTemporary;
             if (bRoof != null)
             {
                 bRoof.CopyValuesTo(roof);

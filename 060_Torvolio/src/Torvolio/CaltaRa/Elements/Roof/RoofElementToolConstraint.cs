@@ -120,7 +120,8 @@ public class RoofElementToolConstraint : ToolConstraint
 						// gives 0.1, so the centre stays between 0.1 and 0.9.
 						double num3 = 0.5 * num / num2;
 						double num4 = 1.0 - num3;
-						constraintLine.OnLineSegment(point, 1E-05, out var lambda);
+						double lambda = 0.0;
+						constraintLine.OnLineSegment(point, 1E-05, ref lambda);
 						if (lambda < num3 || lambda > num4)
 						{
 							Vector3 vector2 = null;

@@ -189,7 +189,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
          mountingData = new RoofMountingData( p.mountingData );
          mountingResult = new RoofMountingResult( p.mountingResult );
          // Ties the cloned result to the cloned mounting data rather than the source's.
-         mountingResult.ddp( mountingData );
+         mountingResult.devSetMountingData( mountingData );
          // The grid is cloned so the copy can change flags without touching the source.
          mountingGrid = (MountingGridFieldFlags[,])p.mountingGrid.Clone();
          elementFillProps = new HatchFillProperties( p.elementFillProps );
@@ -1559,7 +1559,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             destination.mountingResult.CopyValuesFrom( mountingResult );
             // The copied result is tied to the destination's mounting data instead of the
             // source's.
-            destination.mountingResult.ddp( destination.mountingData );
+            destination.mountingResult.devSetMountingData( destination.mountingData );
             destination.elementFillProps.CopyValuesFrom( elementFillProps );
             destination.areaLineProps.CopyValuesFrom( areaLineProps );
             destination.areaFillProps.CopyValuesFrom( areaFillProps );

@@ -868,7 +868,8 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 					{
 						continue;
 					}
-					if (!l2d.OnLineSegment(anchor2d, 1e-05, out double lambda))
+					double lambda = 0.0;
+					if (!l2d.OnLineSegment(anchor2d, 1e-05, ref lambda))
 					{
 						continue;
 					}
@@ -938,7 +939,8 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
 					{
 						continue;
 					}
-					if (!lc2d.OnLineSegment(v2d, 1e-05, out double lambda))
+					double lambda = 0.0;
+					if (!lc2d.OnLineSegment(v2d, 1e-05, ref lambda))
 					{
 						continue;
 					}

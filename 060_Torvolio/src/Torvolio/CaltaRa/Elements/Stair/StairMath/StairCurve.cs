@@ -1451,6 +1451,17 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 		}
 
+		/// <summary>
+		/// True when elements i and j are both arcs turning the same way (their signed radii have
+		/// the same sign).
+		/// </summary>
+		internal bool IsSameDirection(int i, int j)
+		{
+			if (!IsArc(i) || !IsArc(j))
+				return false;
+			return ((ab.ArcCurveEle)mElements[i]).mdRadius * ((ab.ArcCurveEle)mElements[j]).mdRadius > 0.0;
+		}
+
 		//
 		// double check control 
 		//

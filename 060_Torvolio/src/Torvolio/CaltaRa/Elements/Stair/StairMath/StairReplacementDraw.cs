@@ -67,7 +67,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
             try
             {
                 //get flags
-                eReplacementViewType replacementViewType = cis.mProps.ReplacementViewType;
+                eReplacementViewType replacementViewType = cis.Props.ReplacementViewType;
 
                 //get the partition polys
                 Poly3List polysPartitions = GetStairReplacementPolyByType(replacementViewType);
@@ -469,7 +469,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         {
             get
             {
-                double dHeight = cis.mProps.LevelEnd - cis.mProps.LevelStart;
+                double dHeight = cis.Props.LevelEnd - cis.Props.LevelStart;
                 double walkingLineLength = cit.CurveWalkingLine.Lenght;
                 // A walking line of zero length makes fak infinite or NaN, and the returned
                 // distance then becomes zero or NaN.

@@ -736,7 +736,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			SolidCollList solidCollList = new SolidCollList();
 			foreach (CurveBaseEle curveBaseEle in stairs.Elements)
 			{
-				if (curveBaseEle is LineNode)
+				if (curveBaseEle is ab.LineCurveEle)
 				{
 					Vector2List vector2List = CurveBaseEle.ClippSpline(true, curveBaseEle.StartX, curveBaseEle.EndX, HandrailSplineList);
 					if (vector2List != null)
@@ -1334,7 +1334,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				double[] array = new double[bezierLines.Count];
 				for (int j = 0; j < bezierLines.Count - 1; j++)
 				{
-					array[j] = StairCurve.ComputeRadius(Radius, bezierLines[j], bezierLines[j + 1]);
+					array[j] = StairCurve.GetFilletRadius(Radius, bezierLines[j], bezierLines[j + 1]);
 				}
 				for (int k = 0; k < bezierLines.Count - 1; k++)
 				{
