@@ -316,11 +316,11 @@ namespace Torvolio.ZenlaFen
         {
             Document activeDoc = Application.ActiveDocument;
             BaseObjectCollList selObjs = null;
-            Modifications mods = Modifications.NoModification;
+            Modifications mods = Modifications.None;
             bool singleGroup = false;
             if (activeDoc != null)
             {
-                mods = activeDoc.GetSelectedObjectsModifications(true);
+                mods = activeDoc.GetSelectedObjectsModifications();
                 selObjs = activeDoc.SelectedObjects;
                 singleGroup = activeDoc.SelectedObjectsAreOneGroup;
             }
@@ -334,27 +334,27 @@ namespace Torvolio.ZenlaFen
                 {
                     if (t.Key == "MoveSelection" || t.Key == "MoveSelectionPoint")
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.BasicModifyAble));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.Move));
                     }
                     else if (t.Key == "RotateSelectionViewPlane" || t.Key == "RotateSelectionPointViewPlane") // rotate in view-plane
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateViewPlaneAble));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateInViewPlane));
                     }
                     else if (t.Key == "RotateSelectionXAxis" || t.Key == "RotateSelectionXPointAxis")  // rotate about x-axis
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateXAble));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateX));
                     }
                     else if (t.Key == "RotateSelectionYAxis" || t.Key == "RotateSelectionYPointAxis")  // rotate about y-axis
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateYAble));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateY));
                     }
                     else if (t.Key == "RotateSelectionZAxis" || t.Key == "RotateSelectionZPointAxis")  // rotate about z-axis
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateZAble));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.RotateZ));
                     }
                     else if (t.Key == "DrawingPriorityMax" || t.Key == "DrawingPriorityMin" || t.Key == "DrawingPriorityUp" || t.Key == "DrawingPriorityDown")
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.PriorityAble));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.ChangeDrawingPriority));
                     }
                     else if (t.Key == "GroupObjects")
                     {
@@ -370,16 +370,16 @@ namespace Torvolio.ZenlaFen
                     {
                         // Tools tested against a count of one appear only when exactly one object
                         // is selected.
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.CopyAble) && selObjs != null && selObjs.Count == 1);
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.Copy) && selObjs != null && selObjs.Count == 1);
                     }
                     else if (t.Key == "CopySelectionPoint")
                     {
                         // Both flags must be set; either one alone hides the tool.
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.BasicModifyAble) && FlagSet.AnyFlagsSet(mods, Modifications.DynamicCutPoint));
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.Move) && FlagSet.AnyFlagsSet(mods, Modifications.Copy));
                     }
                     else if (t.Key == "AssignProperties")
                     {
-                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.AssignPropertiesAble) && selObjs != null && selObjs.Count == 1);
+                        SetToolVisible(t, FlagSet.AnyFlagsSet(mods, Modifications.AssignProperties) && selObjs != null && selObjs.Count == 1);
                     }
                     else if (t.Key == "MirrorAxis")
                     {

@@ -63,12 +63,12 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref viewMenuEntries);
           if (this.mainToolbar.Tools["ViewMenu"] is PopupMenuTool pv)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.View)
+            if (menuEntry.SubCategory == SubMenuCategories.ViewForms)
             {
               p_popupMenu       = pv;
               p_addFirstInGroup = viewMenuEntries.Count == 1;
             }
-            else if (menuEntry.SubCategory == SubMenuCategories.ViewSettings)
+            else if (menuEntry.SubCategory == SubMenuCategories.ViewOptions)
             {
               p_popupMenu         = pv;
               p_addFirstInGroup   = false;  // is global...
@@ -96,32 +96,32 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref outputMenuEntries);
           if (this.mainToolbar.Tools["OutputMenu"] is PopupMenuTool pm)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.OutputToPrint ||
-                menuEntry.SubCategory == SubMenuCategories.OutputListDataToPrint ||
-                menuEntry.SubCategory == SubMenuCategories.Output)
+            if (menuEntry.SubCategory == SubMenuCategories.OutputLists ||
+                menuEntry.SubCategory == SubMenuCategories.OutputRoombook ||
+                menuEntry.SubCategory == SubMenuCategories.OutputReports)
             {
               if (pm.Tools["Reports"] is PopupMenuTool pmr)
               {
-                if (menuEntry.SubCategory == SubMenuCategories.Output)
+                if (menuEntry.SubCategory == SubMenuCategories.OutputReports)
                   p_popupMenu = pmr;
-                else if (menuEntry.SubCategory == SubMenuCategories.OutputToPrint)
+                else if (menuEntry.SubCategory == SubMenuCategories.OutputLists)
                   p_popupMenu = pmr.Tools["Lists"] as PopupMenuTool;
-                else if (menuEntry.SubCategory == SubMenuCategories.OutputListDataToPrint)
+                else if (menuEntry.SubCategory == SubMenuCategories.OutputRoombook)
                   p_popupMenu = pmr.Tools["Roombook"] as PopupMenuTool;
 
                 pmr.SharedProps.Enabled = true;
               }
             }
-            else if (menuEntry.SubCategory == SubMenuCategories.Output2D2Img)
+            else if (menuEntry.SubCategory == SubMenuCategories.Output2DFormats)
               p_popupMenu = pm.Tools["2DFormats"] as PopupMenuTool;
 
-            else if (menuEntry.SubCategory == SubMenuCategories.Output3D)
+            else if (menuEntry.SubCategory == SubMenuCategories.Output3DOutput)
               p_popupMenu = pm.Tools["3DOutput"] as PopupMenuTool;
 
-            else if (menuEntry.SubCategory == SubMenuCategories.OutputGCode)
+            else if (menuEntry.SubCategory == SubMenuCategories.OutputBatch)
               p_popupMenu = pm.Tools["BatchOutput"] as PopupMenuTool;
 
-            else if (menuEntry.SubCategory == SubMenuCategories.Mach)
+            else if (menuEntry.SubCategory == SubMenuCategories.OutputCNC)
               p_popupMenu = pm.Tools["CNC"] as PopupMenuTool;
           }
         break;
@@ -234,9 +234,9 @@ namespace Torvolio.ZenlaFen
             p_popupMenu.Tools.AddTool(menuEntry.Key);
 
           // and to toolbar?
-          if (menuEntry.SubCategory == SubMenuCategories.ViewSettings)
+          if (menuEntry.SubCategory == SubMenuCategories.ViewOptions)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.ViewSettings)
+            if (menuEntry.SubCategory == SubMenuCategories.ViewOptions)
             {
               PopupMenuTool pms = this.toolbarsManager.Tools["UserInterface"] as PopupMenuTool;
               pms.Tools.Add(p_menuTool);
@@ -432,7 +432,7 @@ namespace Torvolio.ZenlaFen
       p_butTool.SharedProps.Enabled = false;
 
       // Any other style keeps the manager's default display style.
-      if(tool.DisplayStyle == ToolsData.ToolStyle.IconAndText)
+      if(tool.DisplayStyle == ToolsData.ToolStyle.ImageAndText)
         p_butTool.SharedProps.DisplayStyle = ToolDisplayStyle.ImageAndText;
 
       this.toolbarsManager.Tools.Add(p_butTool);

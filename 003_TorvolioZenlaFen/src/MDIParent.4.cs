@@ -456,7 +456,7 @@ namespace Torvolio.ZenlaFen
           // Wenn es sich nicht um das "endgültige" Untermenu handelt, dann handelt es sich um ein PopUpMenu
           if (td.SubOrHowTools != null && td.SubOrHowTools.Count > 0)
             tb = new PopupMenuTool(td.ToolID.ToString());
-          else if (td.ToolType == ToolsData.TypeOfTool.PopupControlContainerTool)
+          else if (td.ToolType == ToolsData.TypeOfTool.CustomContainer)
           {
             tb = new PopupControlContainerTool(td.ToolID.ToString());
             tb.Control = td.ContainerControl;

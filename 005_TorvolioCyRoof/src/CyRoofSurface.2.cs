@@ -58,6 +58,15 @@ namespace Torvolio.CyRoof
     }
 
     /// <summary>
+    /// The edge that starts at the point of the index (its point, P2 its end), or null when that
+    /// point is no edge.
+    /// </summary>
+    public new CyRoofEdge GetEdge(int index)
+    {
+      return Points[index] as CyRoofEdge;
+    }
+
+    /// <summary>
     /// The info of the edge at the index, or null when that point carries none.
     /// </summary>
     public CyRoofEdgeInfo GetEdgeInfo(int index)

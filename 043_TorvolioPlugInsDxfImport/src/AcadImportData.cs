@@ -361,7 +361,7 @@ namespace Torvolio.PlugIns.DxfImport
                 // coordinates.
                 _result.ClipBounds (MIN_HARD_CENTER_COORD, MAX_HARD_CENTER_COORD);
                 // Called only for its side effect on metafile objects; its result is discarded.
-                _result.GetDrawingRect (null, null, GetDrawingRectFlags.MetaFilesOnly);
+                _result.GetDrawingRect (null, null);
             }
 
             return (_result);

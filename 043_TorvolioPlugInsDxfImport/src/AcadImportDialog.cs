@@ -278,7 +278,7 @@ public class AcadImportDialog : CyDialog
         // Extents combine block contents and top-level entities; only entities whose layer is
         // selected or unknown contribute.
         acadImportData.BlockList.AddBounds(bBox);
-        acadImportData.AddBounds(bBox);
+        acadImportData.HardCenteringBBox(bBox);
         numWidth.Value = bBox.Width;
         numHeight.Value = bBox.Height;
     }

@@ -55,6 +55,11 @@ namespace Torvolio.CyCore
 
 		bool SaveDocument(IWin32Window owner, bool forceSaveAs);
 
+		/// <summary>
+		/// Saves every open document; true when the user cancelled (the rest are then not saved).
+		/// </summary>
+		bool SaveAllDocuments(IWin32Window owner);
+
 		List<string> EmergencySaveAllDocuments();
 
 		bool CloseDocument(IWin32Window owner);

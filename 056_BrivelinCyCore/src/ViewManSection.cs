@@ -397,7 +397,108 @@ namespace Torvolio.CyCore
 				}
 			}
 
-			// the cut faces: the segments joined to closed outlines
+			InsertCutOutlines(baseObject, cutSegments, lineProps, fillProps, objectBehaviorFlags, priority);
+		}
+
+		/// <summary>
+		/// Cuts the solid at the section plane like <see cref="InsertMeshObject"/>: the cut faces
+		/// are outlined with <see cref="ClipLineProps"/> and filled (with <paramref name="fillProps"/>
+		/// or, when that is empty, <see cref="ClipDefaultFillProps"/>); the edges of its faces behind
+		/// the plane are drawn with <paramref name="lineProps"/>.
+		/// </summary>
+		public virtual void InsertSolid(BaseObject baseObject, Torvolio.CySolid.Solid solid,
+				LineProperties lineProps, FillProperties fillProps, V2DObjectBehaviorFlags objectBehaviorFlags)
+		{
+			if (baseObject == null || solid == null)
+			{
+				return;
+			}
+			int priority = baseObject.DrawingPriority;
+			List<Vector3[]> cutSegments = new List<Vector3[]>();
+			foreach (Poly3Ex face in solid.FacesPolys())
+			{
+				List<List<Vector3>> contours = new List<List<Vector3>>();
+				foreach (Poly3 contour in face.Contours)
+				{
+					List<Vector3> points = new List<Vector3>();
+					foreach (Vector3 point in contour.Points)
+					{
+						points.Add(WCtoViewManC(point));
+					}
+					if (points.Count > 1)
+					{
+						contours.Add(points);
+					}
+				}
+				if (contours.Count == 0)
+				{
+					continue;
+				}
+				// the face normal (Newell) of the outer contour
+				List<Vector3> outer = contours[0];
+				double nx = 0.0, ny = 0.0, nz = 0.0;
+				for (int i = 0; i < outer.Count; i++)
+				{
+					Vector3 a = outer[i];
+					Vector3 b = outer[(i + 1) % outer.Count];
+					nx += (a.y - b.y) * (a.z + b.z);
+					ny += (a.z - b.z) * (a.x + b.x);
+					nz += (a.x - b.x) * (a.y + b.y);
+				}
+
+				// the cut of the face with the section plane: the crossings of its contours, paired
+				// along the cut line (a point on the plane counts as behind it)
+				List<Vector3> crossings = new List<Vector3>();
+				foreach (List<Vector3> points in contours)
+				{
+					for (int i = 0; i < points.Count; i++)
+					{
+						Vector3 a = points[i];
+						Vector3 b = points[(i + 1) % points.Count];
+						if ((a.z > Epsilon) != (b.z > Epsilon))
+						{
+							crossings.Add(PointAtDepthZero(a, b));
+						}
+					}
+				}
+				// the cut line runs along normal x (0, 0, 1)
+				double dx = ny, dy = -nx;
+				crossings.Sort((p, q) => (p.x * dx + p.y * dy).CompareTo(q.x * dx + q.y * dy));
+				for (int i = 0; i + 1 < crossings.Count; i += 2)
+				{
+					if (!NearEqual(crossings[i], crossings[i + 1]))
+					{
+						cutSegments.Add(new Vector3[] { crossings[i], crossings[i + 1] });
+					}
+				}
+
+				// the edges behind the plane; with hidden lines removed only of faces turned to the viewer
+				if (this.hiddenLineRemoval && nz < 0.0)
+				{
+					continue;
+				}
+				foreach (List<Vector3> points in contours)
+				{
+					for (int i = 0; i < points.Count; i++)
+					{
+						Vector3 p1 = new Vector3(points[i]);
+						Vector3 p2 = new Vector3(points[(i + 1) % points.Count]);
+						if (ClipSegment(ref p1, ref p2))
+						{
+							base.InsertLineSegment(baseObject, ViewManCtoWC(p1), ViewManCtoWC(p2), lineProps, objectBehaviorFlags, priority);
+						}
+					}
+				}
+			}
+			InsertCutOutlines(baseObject, cutSegments, lineProps, fillProps, objectBehaviorFlags, priority);
+		}
+
+		/// <summary>
+		/// The cut faces: the segments joined to closed outlines, filled; open pieces as lines.
+		/// </summary>
+		private void InsertCutOutlines(BaseObject baseObject, List<Vector3[]> cutSegments,
+				LineProperties lineProps, FillProperties fillProps, V2DObjectBehaviorFlags objectBehaviorFlags, int priority)
+		{
 			FillProperties cutFill = fillProps != null && !IsEmptyFill(fillProps) ? fillProps : this.clipDefaultFillProps;
 			LineProperties cutLine = this.clipLineProps ?? lineProps;
 			foreach (List<Vector3> outline in JoinSegments(cutSegments))

@@ -1037,6 +1037,34 @@ namespace Torvolio.CyCore
 			worldView.Render(world,camera);
 		}
 
+		/// <summary>
+		/// Turns the camera, placed by the caller, to the building: a top view keeps looking
+		/// straight down at the height of <paramref name="center"/>, a side view stands at
+		/// <paramref name="position"/> and looks level at the centre. Then the view is drawn anew.
+		/// </summary>
+		public void AdjustView(bool top, Vector3 center, Vector3 position)
+		{
+			if (center == null || position == null)
+				return;
+			Vector3 target;
+			if (top)
+			{
+				target = new Vector3(camera.Position.x, camera.Position.y, center.z);
+			}
+			else
+			{
+				camera.Position = new Vector3(position);
+				target = new Vector3(center.x, center.y, position.z);
+			}
+			// A target on the camera gives no direction: the camera keeps the one it has.
+			if (!target.NearEqual(camera.Position))
+				camera.Target = target;
+			if (view == null || viewForm == null)
+				return;
+			worldView.Render(world, camera);
+			viewForm.Invalidate();
+		}
+
 		#region Drag Management
 
         // This is a item reference from the picked dragInformationList.
@@ -1792,6 +1820,13 @@ namespace Torvolio.CyCore
 		public virtual ICameraNode Camera
 		{
 			get			{	return camera;			}
+		}
+		/// <summary>
+		/// The scene node hit by the last pick under the cursor (null when nothing was hit).
+		/// </summary>
+		public ISceneNode LastPickedObject
+		{
+			get			{	return lastPickedObject;	}
 		}
 		public virtual bool InternalLightsOn
 		{

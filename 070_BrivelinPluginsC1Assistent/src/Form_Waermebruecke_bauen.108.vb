@@ -40,7 +40,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Auswahl_Temp As Integer
             ' The item data of the selected entry, not its position in the list, decides the
             ' calculation type and whether dimension chains are drawn below.
-            Auswahl_Temp = Auswahl_Berechungsart.GetItemData(Auswahl_Berechungsart.SelectedIndex)
+            Auswahl_Temp = Microsoft.VisualBasic.Compatibility.VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             Detail_108011_Abmessungen()
 

@@ -12,7 +12,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' This value is read once and decides both the calculation type and whether dimension
             ' chains are drawn.
-            Dim Berechnungsart As Integer = Auswahl_Berechungsart.GetItemData(Auswahl_Berechungsart.SelectedIndex)
+            Dim Berechnungsart As Integer = Microsoft.VisualBasic.Compatibility.VB6.GetItemData(Auswahl_Berechungsart, Auswahl_Berechungsart.SelectedIndex)
 
             ' Parameter berechnen
             Detail_109008_Abmessungen()
@@ -219,9 +219,9 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
 
             ' Komponenten beschriften
-            Text_einfuegen(psiDetail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.eCenter)
-            Text_einfuegen(psiDetail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.eCenter)
-            Text_einfuegen(psiDetail, Punkt(212), My.Resources.Name_Auswahl_109_008, Torvolio.CyGUI.Drawing.HAlignment.eCenter)
+            Text_einfuegen(psiDetail, Punkt(210), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(psiDetail, Punkt(211), My.Resources.Text_Beheizt, Torvolio.CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(psiDetail, Punkt(212), My.Resources.Name_Auswahl_109_008, Torvolio.CyGUI.Drawing.HAlignment.Center)
 
             ' Flags are drawn only when Beschriftung is True; dimension chains and text labels do
             ' not depend on it.

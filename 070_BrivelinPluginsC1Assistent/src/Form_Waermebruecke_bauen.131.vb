@@ -525,7 +525,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' A Typ not listed leaves every value at its default (empty colour, Nothing text, zeros,
         ' default bndType), and the boundary is still created.
         Select Case Typ
-            Case RBTyp.Aussenluft
+            Case RBTyp.Aussenwand_Aussen
                 ' Alpha is set explicitly. The two DarkViolet entries use 150 and so draw
                 ' semi-transparent.
                 Farbe = Color.FromArgb(255, Color.DarkBlue)
@@ -535,7 +535,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = -5
                 f_Rs = 0.04
                 bndType = BoundaryType.ExternalAir
-            Case RBTyp.Innenluft
+            Case RBTyp.Aussenwand_Innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Außenwand (Innen)"
                 Psi_Temp = 20
@@ -559,7 +559,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 20
                 f_Rs = 0.25
                 bndType = BoundaryType.InternalAir
-            Case RBTyp.Innenwand_auf_Bodenplatte_aussen
+            Case RBTyp.Innenwand_Bodenplatte_Aussen
                 Farbe = Color.FromArgb(255, Color.DarkRed)
                 Text = "Innenwand auf Bodenplatte (Außen)"
                 Psi_Temp = 5
@@ -567,7 +567,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 10
                 f_Rs = 0
                 bndType = BoundaryType.Ground
-            Case RBTyp.Innenwand_auf_Bodenplatte_innen
+            Case RBTyp.Innenwand_Bodenplatte_Innen
                 Farbe = Color.FromArgb(255, Color.OrangeRed)
                 Text = "Innenwand auf Bodenplatte (Innen)"
                 Psi_Temp = 20
@@ -575,7 +575,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 20
                 f_Rs = 0.25
                 bndType = BoundaryType.InternalAir
-            Case RBTyp.Wand_zum_Erdreich_aussen
+            Case RBTyp.Wand_Erdreich_Aussen
                 Farbe = Color.FromArgb(255, Color.MediumVioletRed)
                 Text = "Wand zum Erdreich (Einbindung > 1m) (Außen)"
                 Psi_Temp = 5
@@ -583,7 +583,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 0
                 f_Rs = 0
                 bndType = BoundaryType.Ground
-            Case RBTyp.Wand_zum_Erdreich_innen
+            Case RBTyp.Wand_Erdreich_Innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Wand zum Erdreich (Einbindung > 1m) (Innen)"
                 Psi_Temp = 20
@@ -607,7 +607,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 20
                 f_Rs = 0.25
                 bndType = BoundaryType.InternalAir
-            Case RBTyp.Wand_zum_unbeheizten_Keller_aussen
+            Case RBTyp.Wand_unbeheizt_Aussen
                 Farbe = Color.FromArgb(255, Color.DarkGreen)
                 Text = "Wand zum unbeheiztem Keller (Außen)"
                 Psi_Temp = 5
@@ -615,7 +615,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 10
                 f_Rs = 0.13
                 bndType = BoundaryType.ExternalAir
-            Case RBTyp.Wand_zum_unbeheizten_Keller_innen
+            Case RBTyp.Wand_unbeheizt_Innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Wand zum unbeheiztem Keller (Innen)"
                 Psi_Temp = 20
@@ -639,7 +639,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 20
                 f_Rs = 0.13
                 bndType = BoundaryType.InternalAir
-            Case RBTyp.Obere_Decke_beheizt_Dach_unbeheizt_aussen
+            Case RBTyp.Geschossdecke_unbeheizter_Dachraum_Aussen
                 Farbe = Color.FromArgb(255, Color.Magenta)
                 Text = "Obere Geschossdecke (Dachraum unbeheizt) (Außen)"
                 Psi_Temp = 0
@@ -647,7 +647,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = -5
                 f_Rs = 0.1
                 bndType = BoundaryType.ExternalAir
-            Case RBTyp.Obere_Decke_beheizt_Dach_unbeheizt_innen
+            Case RBTyp.Geschossdecke_unbeheizter_Dachraum_Innen
                 Farbe = Color.FromArgb(150, Color.DarkViolet)
                 Text = "Obere Geschossdecke (Dachraum unbeheizt) (Innen)"
                 Psi_Temp = 20
@@ -655,7 +655,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 20
                 f_Rs = 0.25
                 bndType = BoundaryType.InternalAir
-            Case RBTyp.Oberstes_Geschoss_Dach_als_Systemgrenze_aussen
+            Case RBTyp.Dach_Aussen
                 Farbe = Color.FromArgb(255, Color.Blue)
                 Text = "Dach (als Systemgrenze) (Außen)"
                 Psi_Temp = -5
@@ -663,7 +663,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = -5
                 f_Rs = 0.04
                 bndType = BoundaryType.ExternalAir
-            Case RBTyp.Oberstes_Geschoss_Dach_als_Systemgrenze_innen
+            Case RBTyp.Dach_Innen
                 Farbe = Color.FromArgb(150, Color.DarkViolet)
                 Text = "Dach (als Systemgrenze) (Innen)"
                 Psi_Temp = 20
@@ -671,7 +671,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 f_Temp = 20
                 f_Rs = 0.25
                 bndType = BoundaryType.InternalAir
-            Case RBTyp.Erdreich
+            Case RBTyp.Erdreich_Spezial
                 Farbe = Color.FromArgb(255, Color.MediumVioletRed)
                 Text = "Erdreich"
                 Psi_Temp = 7.5

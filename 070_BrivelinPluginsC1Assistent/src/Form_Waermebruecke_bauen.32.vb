@@ -184,7 +184,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialien(6) = AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
         Materialien(7) = AECManager.MaterialDatabase.FindMaterial(Material_Holz)
 
-        For x = 1 To Materialanzahl
+        For x As Integer = 1 To Materialanzahl
             Auswahl_Material(x).InitMaterialSelector(Materialien(x))
         Next
 
@@ -484,7 +484,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialien(7) = AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
         Materialien(8) = AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
 
-        For x = 1 To Materialanzahl
+        For x As Integer = 1 To Materialanzahl
             Auswahl_Material(x).InitMaterialSelector(Materialien(x))
         Next
 

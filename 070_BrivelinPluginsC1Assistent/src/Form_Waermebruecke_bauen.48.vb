@@ -1,3 +1,4 @@
+Imports Microsoft.VisualBasic.Compatibility.VB6
 Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials
 Imports Torvolio.CyCore

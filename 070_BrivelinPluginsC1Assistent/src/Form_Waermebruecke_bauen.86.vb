@@ -455,7 +455,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' Selectors 1 to max_material must exist in Auswahl_Material. Whatever FindMaterial
         ' returns is handed on unchanged.
-        For x = 1 To max_material
+        For x As Integer = 1 To max_material
             Auswahl_Material(x).InitMaterialSelector(Material(x))
         Next
 

@@ -343,7 +343,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
     {
       // The angle follows the p1 to p2 direction in the XY plane only; z is dropped.
       double textAngle = BMeasureLine.GetMeasureTextAngle( new Vector2( p2.x - p1.x, p2.y - p1.y ) );
-      return new V2DDimText( new Vector2( pos ), text, font, worldHeight, worldWidth, textData.Scaled, textAngle, textData.Color, 1, textData.HAlign, textData.VAlign, V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.MouseHitTestable, 10 );
+      return new V2DDimText( new Vector2( pos ), text, font, worldHeight, worldWidth, textData.Scaled, textAngle, textData.Color, 1, textData.HAlign, textData.VAlign, V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.Selectable, 10 );
     }
 
     /// <summary>
@@ -611,7 +611,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
       }
 
       // Correct/Adopt all the missing/needed properties.
-      Line2 line = new Line2( p2, v );
+      Line2 line = new Line2( new Vector2( p2 ), new Vector2( v ) );
       // Skipped when p2 and v coincide, since no direction can be derived from them.
       if ( Util.Abs( line.Length ) > 0.00001 )
       {

@@ -76,7 +76,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 			mSwitches = null;
 			// This is a static setter, so every switch parsed afterwards, in any instance, uses
 			// the decimal separator of the current UI culture.
-			AcadTextSwitch.DecimalSeparator = System.Windows.Forms.Application.CurrentCulture.NumberFormat.NumberDecimalSeparator;
+			AcadTextSwitch.decimalSeparator = System.Windows.Forms.Application.CurrentCulture.NumberFormat.NumberDecimalSeparator;
 			mPoint = point;
 			mTextData = new TextData();
 			// Must run before CreateFont, because parsing the first font switch sets the family,
@@ -550,14 +550,14 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 				foreach (AcadTextSwitch textSwitch in switchLists[i])
 				{
 					// A switch with no end index reaches to the last character of its part.
-					if (textSwitch.EndIndex < 0)
+					if (textSwitch.indexEnd < 0)
 					{
-						textSwitch.EndIndex = substrings[i].Length - 1;
+						textSwitch.indexEnd = substrings[i].Length - 1;
 					}
 					// Only the first font switch across the whole text sets the base font.
 					if ((hasSetFontType == false) && (textSwitch.IsFontSwitch == true))
 					{
-						ParseSwitchAttributes(textSwitch.Attributes, mTextData);
+						ParseSwitchAttributes(textSwitch.str, mTextData);
 						hasSetFontType = true;
 					}
 				}
@@ -580,8 +580,8 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 				{
 					foreach (AcadTextSwitch textSwitch in switchLists[i])
 					{
-						textSwitch.InsertionIndex += formattedString.Length;
-						textSwitch.EndIndex += formattedString.Length;
+						textSwitch.indexStart += formattedString.Length;
+						textSwitch.indexEnd += formattedString.Length;
 						mSwitches.Add(textSwitch);
 					}
 					formattedString += substrings[i];
@@ -667,10 +667,10 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 					break;
 				}
 				AcadTextSwitch textSwitch = new AcadTextSwitch();
-				textSwitch.InsertionIndex = formattedString.Length;
-				textSwitch.EndIndex = formattedString.Length;
+				textSwitch.indexStart = formattedString.Length;
+				textSwitch.indexEnd = formattedString.Length;
 				// The attribute string keeps its leading backslash but not the ";".
-				textSwitch.Attributes = message.Substring(startIndex, endIndex - startIndex);
+				textSwitch.str = message.Substring(startIndex, endIndex - startIndex);
 				textSwitches.Add(textSwitch);
 				currentIndex = endIndex + 1;
 			}

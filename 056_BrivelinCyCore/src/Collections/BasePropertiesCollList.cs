@@ -46,6 +46,19 @@ namespace Torvolio.CyCore.Collections
 			}
 		}
 
+		/// <summary>
+		/// A list with the elements of the collection (none when it is null) and room for at least
+		/// capacity elements.
+		/// </summary>
+		public BasePropertiesCollList(BasePropertiesCollList collection, int capacity) : this(Math.Max(capacity, collection != null ? collection.Count : 0))
+		{
+			if (collection != null)
+			{
+				this.isUnique = collection.isUnique;
+				this.AddRange(collection);
+			}
+		}
+
 		public BasePropertiesCollList(BaseProperties[] array) : this(array != null ? array.Length : 16)
 		{
 			if (array != null)

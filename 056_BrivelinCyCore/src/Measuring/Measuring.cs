@@ -104,6 +104,16 @@ namespace Torvolio.CyCore.Measuring
 		}
 
 		/// <summary>
+		/// Measures along a polygon and writes the result into the drawing as a text
+		/// (<see cref="MeasuringToolPolygonText"/>).
+		/// </summary>
+		public static void OnMeasuringHow5Click(IView activeView)
+		{
+			if (activeView != null && activeView.IsGraphicView && activeView.Document != null)
+				activeView.Document.ToolStack.Push(new MeasuringToolPolygonText(activeView.Document, activeView.ActiveFoil), true);
+		}
+
+		/// <summary>
 		/// Edits a fresh default instance, so changes here are not kept anywhere.
 		/// </summary>
 		public static void OnMeasuringRightClick(IView activeView)

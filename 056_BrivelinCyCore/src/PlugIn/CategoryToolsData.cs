@@ -28,6 +28,7 @@ namespace Torvolio.CyCore.PlugIn
 			this.CategoryName = string.Empty;
 			this.CategoryImageIndex = -1;
 			this.CategoryTools = new ToolsDataList();
+			this.DocumentRelated = true;
 		}
 
 		public Guid CategoryID
@@ -38,6 +39,13 @@ namespace Torvolio.CyCore.PlugIn
 		public string CategoryName { get; set; }
 
 		public int CategoryImageIndex { get; set; }
+
+		public string CategoryToolTipText { get; set; }
+
+		/// <summary>
+		/// Whether the category is shown only while a document is open.
+		/// </summary>
+		public bool DocumentRelated { get; set; }
 
 		public ImageList CategoryAndToolsImageList { get; set; }
 

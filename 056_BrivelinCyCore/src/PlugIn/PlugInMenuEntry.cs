@@ -68,6 +68,12 @@ namespace Torvolio.CyCore.PlugIn
 		/// </summary>
 		public int EntryIndex { get; set; }
 
+		/// <summary>
+		/// The number of the entry among the entries of its plug-in (the main window finds an
+		/// entry's key by its plug-in and this number).
+		/// </summary>
+		public int PlugInIndex { get; set; }
+
 		public List<PlugInMenuEntry> SubEntries { get; set; }
 
 		public bool FirstInGroup { get; set; }

@@ -1,5 +1,7 @@
 using System;
+using System.Windows.Forms;
 using Torvolio.CyCore.Settings;
+using Torvolio.CyCore.Tools;
 
 namespace Torvolio.CyCore.PlugIn
 {
@@ -44,7 +46,23 @@ namespace Torvolio.CyCore.PlugIn
 			NonLocking,
 			MouseClick,
 			SimpleToolObject,
-			TYPE_2
+			TYPE_2,
+			/// <summary>A tool that starts tools only (it takes its right click itself).</summary>
+			ToolsOnly,
+			/// <summary>A tool that opens a form only (it takes its right click itself).</summary>
+			FormOnly
+		}
+
+		/// <summary>
+		/// How the main window shows the tool's button.
+		/// </summary>
+		public enum ToolStyle
+		{
+			/// <summary>The window's usual style.</summary>
+			None,
+			ImageOnly,
+			ImageAndText,
+			CheckButton
 		}
 
 		private readonly Guid toolID;
@@ -59,6 +77,7 @@ namespace Torvolio.CyCore.PlugIn
 		private bool enabled;
 		private bool visible;
 		private bool documentRelated;
+		private TypeOfTool? ribbonToolType;
 
 		public ToolsData(Guid toolID)
 		{
@@ -181,5 +200,103 @@ namespace Torvolio.CyCore.PlugIn
 		public Type AttachToBaseObjectType { get; set; }
 
 		public object Tag { get; set; }
+
+		/// <summary>
+		/// The kind of the tool's button on the ribbon; the kind of the tool when not set.
+		/// </summary>
+		public TypeOfTool RibbonToolType
+		{
+			get { return this.ribbonToolType ?? this.toolType; }
+			set { this.ribbonToolType = value; }
+		}
+
+		/// <summary>
+		/// The ribbon group the tool goes into (its text is the group's key); null: the group the
+		/// tool is added with.
+		/// </summary>
+		public object RibbonGroup { get; set; }
+
+		public ToolStyle DisplayStyle { get; set; }
+
+		/// <summary>
+		/// True: the tool goes onto the main toolbar only, not onto the ribbon.
+		/// </summary>
+		public bool IgnoreRibbonOnAddingTool { get; set; }
+
+		/// <summary>
+		/// True: the click handler gets the tool's own ID instead of the ID of the button clicked.
+		/// </summary>
+		public bool UseIdAsParentId { get; set; }
+
+		/// <summary>
+		/// The control a container tool (<see cref="TypeOfTool.CustomContainer"/>) drops down.
+		/// </summary>
+		public Control ContainerControl { get; set; }
+
+		/// <summary>
+		/// Makes the kind of base object the tool makes (<see cref="AttachToBaseObjectType"/>)
+		/// visible in the view, so that what the tool makes can be seen.
+		/// </summary>
+		public void EnsureObjectVisibility(IView view)
+		{
+			if (this.AttachToBaseObjectType != null)
+			{
+				Tool.EnsureVisibiliy(view, this.AttachToBaseObjectType);
+			}
+		}
+
+		/// <summary>
+		/// The right click of a tool without a right click handler: the dialog of the default
+		/// properties of the kind of base object the tool makes (nothing when it makes none).
+		/// </summary>
+		public void DefaultRightClickHandler()
+		{
+			if (this.AttachToBaseObjectType == null)
+			{
+				return;
+			}
+			foreach (BaseProperties properties in Application.BaseProps)
+			{
+				if (properties.BaseObjectType == this.AttachToBaseObjectType)
+				{
+					properties.ShowDialog();
+					return;
+				}
+			}
+		}
+
+		/// <summary>
+		/// Takes all values of the other description of the same tool (all but its ID).
+		/// </summary>
+		public void UpdateToolsData(ToolsData source)
+		{
+			if (source == null || source == this)
+			{
+				return;
+			}
+			this.toolType = source.toolType;
+			this.ribbonToolType = source.ribbonToolType;
+			this.toolName = source.toolName;
+			this.toolTipText = source.toolTipText;
+			this.toolImageIndex = source.toolImageIndex;
+			this.toolClickHandler = source.toolClickHandler;
+			this.toolRightClickHandler = source.toolRightClickHandler;
+			this.subOrHowTools = source.subOrHowTools;
+			this.isChecked = source.isChecked;
+			this.enabled = source.enabled;
+			this.visible = source.visible;
+			this.documentRelated = source.documentRelated;
+			this.Caption = source.Caption;
+			this.FirstInGroup = source.FirstInGroup;
+			this.IsHiddenByDefault = source.IsHiddenByDefault;
+			this.ToolBarSetting = source.ToolBarSetting;
+			this.AttachToBaseObjectType = source.AttachToBaseObjectType;
+			this.Tag = source.Tag;
+			this.RibbonGroup = source.RibbonGroup;
+			this.DisplayStyle = source.DisplayStyle;
+			this.IgnoreRibbonOnAddingTool = source.IgnoreRibbonOnAddingTool;
+			this.UseIdAsParentId = source.UseIdAsParentId;
+			this.ContainerControl = source.ContainerControl;
+		}
 	}
 }

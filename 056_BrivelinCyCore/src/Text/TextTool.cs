@@ -4,6 +4,7 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 

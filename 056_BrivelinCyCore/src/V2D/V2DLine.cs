@@ -466,6 +466,12 @@ namespace Torvolio.CyCore.V2D
 			return new V2DLine(this);
 		}
 
+		public override void ClipBounds(double minVal, double maxVal)
+		{
+			line.p1.Clamp(minVal, maxVal);
+			line.p2.Clamp(minVal, maxVal);
+		}
+
 		override public void Transform(Matrix4 matrix)
 		{
 			line.Transform(matrix);

@@ -176,6 +176,14 @@ namespace Torvolio.CyCore.V2D
 		public abstract void Transform(Matrix4 matrix);
 
 		/// <summary>
+		/// Clamps the object's coordinates into [minVal, maxVal] (each coordinate on its own).
+		/// An object keeping no coordinates of its own leaves them as they are.
+		/// </summary>
+		public virtual void ClipBounds(double minVal, double maxVal)
+		{
+		}
+
+		/// <summary>
 		/// ctor for V2DObject.
 		/// </summary>
 		public V2DObject() : this(defaultBehaviorFlags)

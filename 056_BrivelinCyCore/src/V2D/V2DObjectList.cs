@@ -332,6 +332,26 @@ namespace Torvolio.CyCore.V2D
 		}
 
 		/// <summary>
+		/// Moves every object of the list by the translation.
+		/// </summary>
+		public void Translate(Vector2 translation)
+		{
+			Transform(Matrix4.Translation(translation.x, translation.y, 0.0));
+		}
+
+		/// <summary>
+		/// Clamps the coordinates of every object of the list into [minVal, maxVal].
+		/// </summary>
+		public void ClipBounds(double minVal, double maxVal)
+		{
+			IV2DObjectEnumerator enumerator = this.GetEnumerator();
+			while (enumerator.MoveNext())
+			{
+				enumerator.Current.ClipBounds(minVal, maxVal);
+			}
+		}
+
+		/// <summary>
 		/// Promotes the owner.
 		/// </summary>
 		/// <param name="newOwner">The new owner.</param>

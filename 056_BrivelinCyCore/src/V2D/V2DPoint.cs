@@ -197,6 +197,10 @@ namespace Torvolio.CyCore.V2D
 		{
 			this.point.Transform(matrix);
 		}
+		public override void ClipBounds(double minVal, double maxVal)
+		{
+			this.point.Clamp(minVal, maxVal);
+		}
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			base.GetObjectData (info, context);

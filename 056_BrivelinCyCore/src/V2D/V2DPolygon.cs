@@ -601,6 +601,17 @@ namespace Torvolio.CyCore.V2D
 		{
 			this.poly.Transform( matrix );
 		}
+
+		public override void ClipBounds( double minVal, double maxVal )
+		{
+			foreach( Poly2 contour in this.poly.Contours )
+			{
+				foreach( Vector2 point in contour.Points )
+				{
+					point.Clamp( minVal, maxVal );
+				}
+			}
+		}
 		
 		/// <summary>
 		/// Populates a <see cref="SerializationInfo" /> for serialization.

@@ -438,6 +438,14 @@ namespace Torvolio.CyCore.V2D
 		}
 
 		/// <summary>
+		/// Clamps the position into [minVal, maxVal].
+		/// </summary>
+		public override void ClipBounds(double minVal, double maxVal)
+		{
+			this.position.Clamp(minVal, maxVal);
+		}
+
+		/// <summary>
 		/// Moves the position; the angle turns and the box scales with the matrix.
 		/// </summary>
 		public override void Transform(Matrix4 matrix)

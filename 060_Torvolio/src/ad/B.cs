@@ -1163,7 +1163,7 @@ namespace ad
                         purlin.Name = ResourceHelper.GetString("strInferiorPurlin");
                         purlin.PlumbDis = kerfHeight;
                         purlin.SuppHeight = roofCrease.ParentSection.JampPurlProps.GetSupportheight();
-                        purlin.MatID = roofElement.MatInfPurlin;
+                        purlin.matId = roofElement.MatInfPurlin;
                         templatePurlinCollection.Add(purlin);
                     }
                 }
@@ -1864,7 +1864,7 @@ namespace ad
             Line2 line = new Line2(new Vector2(axis.Org), new Vector2(axis.End));
             foreach (Poly2 item in polygons)
             {
-                Line2List line2List = item.CreateClippedLines(line, getAll: true);
+                Line2List line2List = item.CreateClippedLines(line, true);
                 if (line2List != null && line2List.Count > 0)
                 {
                     return true;
@@ -2291,7 +2291,7 @@ namespace ad
                         // plane, so the sloping top stays flush.
                         if (Util.Abs(Util.Abs(Vector3.DotProduct(Vector3.Normalize(axis.Dir), slopeDir)) - 1.0) > 1E-05)
                         {
-                            PlanePN roofPlane = new PlanePN(new Vector3(), slopeDir * eavesDir);
+                            PlanePN roofPlane = new PlanePN(new Vector3(), Vector3.CrossProduct(slopeDir, eavesDir));
                             Vector3 side = new Vector3(0.0 - axis.Dir.y, axis.Dir.x, 0.0);
                             side.Normalize();
                             Vector3 sidePoint = new RayXYZ(withDir: false, side * (0.5 * woodWidth), new Vector3(0.0, 0.0, 1.0)).InterSection(roofPlane);

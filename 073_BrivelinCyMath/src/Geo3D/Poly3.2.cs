@@ -25,6 +25,19 @@ namespace Torvolio.CyMath.Geo3D
     }
 
     /// <summary>
+    /// Rectangle between the corners min and max (x and y) at the height of min, counter clockwise.
+    /// </summary>
+    public static Poly3 CreateShapeRectangular(Vector3 min, Vector3 max)
+    {
+      Poly3 shape = new Poly3(4, true);
+      shape.Points.Add(new Vector3(min.x, min.y, min.z));
+      shape.Points.Add(new Vector3(max.x, min.y, min.z));
+      shape.Points.Add(new Vector3(max.x, max.y, min.z));
+      shape.Points.Add(new Vector3(min.x, max.y, min.z));
+      return shape;
+    }
+
+    /// <summary>
     /// The first point (null for an empty polygon).
     /// </summary>
     public Vector3 FirstPoint

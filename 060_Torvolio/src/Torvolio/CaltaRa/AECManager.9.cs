@@ -831,14 +831,14 @@ namespace Torvolio.CaltaRa
 			{
 				CaltaRa.Elements.BaseWall wall = e.BaseObject as CaltaRa.Elements.BaseWall;
 				if (wall != null)
-					wall.AddOrRemoveGrips2D(e, false);
+					wall.UpdatePickedFace(e, false);
 			}
 
 			private static void DeselectingBaseObject(object sender, Torvolio.CyCore.SelectObjectEventArgs e)
 			{
 				CaltaRa.Elements.BaseWall wall = e.BaseObject as CaltaRa.Elements.BaseWall;
 				if (wall != null)
-					wall.AddOrRemoveGrips2D(e, true);
+					wall.UpdatePickedFace(e, true);
 			}
 
             /// <summary>

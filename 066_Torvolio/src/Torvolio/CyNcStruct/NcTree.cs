@@ -501,6 +501,12 @@ namespace Torvolio.CyNcStruct
 
 
 		//-------------------------------------------------------------------
+		// Create/build Torvolio.Solid.Solids of the whole tree.
+		public Torvolio.CyNcStruct.Solids.SolidObjCollection CreateSolids()
+		{return CreateSolids(null, true); }
+
+
+		//-------------------------------------------------------------------
 		// Create/build Torvolio.Solid.Solids.
 		public Torvolio.CyNcStruct.Solids.SolidObjCollection CreateSolids(
 			NcNode root, 

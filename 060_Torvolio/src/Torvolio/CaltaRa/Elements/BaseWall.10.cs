@@ -34,8 +34,8 @@ namespace Torvolio.CaltaRa.Elements
 		/// <summary>
 		/// Takes the wall values that follow from its layer layout. A wall built from layers (a layout
 		/// whose layers have a width) is as thick as its layers together, and when it uses the layout
-		/// bearing, its bearing depth is that of the load-bearing layers (when they have one). A basic wall (no layout or no
-		/// layers) keeps its own thickness and bearing depth.
+		/// bearing, its bearing depth is that of the load-bearing layers (when they have one). A basic
+		/// wall (no layout or no layers) keeps its own thickness and bearing depth.
 		/// </summary>
 		private void CalcWallLayerProps()
 		{

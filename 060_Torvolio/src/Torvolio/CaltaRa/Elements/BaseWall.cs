@@ -75,7 +75,7 @@ namespace Torvolio.CaltaRa.Elements
 		private double[] prevLineSpacings;
 		// the inner material ids of the wall (serialized as InnerMatIDs)
 		private ArrayList bpe;
-		// the hull solid of the wall (ConstructHullSolid)
+		// the hull solid of the wall (ConstructVisuSolid)
 		private Solid bpi;
 		// the segment picked on a wall side (the only selectable one while set)
 		private WallSegment bpk;

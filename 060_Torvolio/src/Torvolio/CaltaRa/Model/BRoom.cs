@@ -877,7 +877,7 @@ namespace Torvolio.CaltaRa.Model
 						{
 							// Several openings on one wall may overlap, so they are merged before
 							// they are added.
-							openingPolys2.CombinePolygons ();
+							openingPolys2 = Poly2Clipper.UnifyPolygons (openingPolys2);
 						}
 						openingPolys.AddRange (openingPolys2);
 					}

@@ -936,7 +936,7 @@ namespace Torvolio.CaltaRa.Model
 		/// </summary>
 		private void OnDocumentInsertedObjects(object sender, InsertObjectsEventArgs e)
 		{
-			if (!e.FromUndo)
+			if (!e.IsUndo)
 			{
 				return;
 			}

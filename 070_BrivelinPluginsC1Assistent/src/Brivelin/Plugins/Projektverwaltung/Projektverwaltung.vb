@@ -1,7 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
-Imports Brivelin.Tools.CyC1.CyC1
 Imports Torvolio.CyCore
 Imports Torvolio.CyCore.PlugIn
 Imports Torvolio.CyGUI
@@ -9,9 +8,9 @@ Imports Torvolio.CyGUI.Controls
 Imports Torvolio.CyPlugIn
 Imports Torvolio.PrilaZo
 Imports Torvolio.PrilaZo.Configuration
-Imports Brivelin.Tools
+Imports Brivelin.Plugins.C1Assistent
 
-Namespace Brivelin.Plugins.Projektverwaltung
+Namespace Global.Brivelin.Plugins.Projektverwaltung
     Public Class Projektverwaltung
         Implements IPlugIn
 #Region "Constructor"
@@ -137,7 +136,7 @@ Namespace Brivelin.Plugins.Projektverwaltung
 
             Dim toolData As New ToolsData(Guid2)
             toolData.ToolName = "Dynamischer Wärmebrückenkatalog"
-            toolData.ToolType = CyCore.PlugIn.ToolsData.TypeOfTool.simpleTool
+            toolData.ToolType = CyCore.PlugIn.ToolsData.TypeOfTool.Simple
             toolData.ToolImageIndex = ImageProjekt
             toolData.ToolTipText = toolData.ToolName
             toolData.SubOrHowTools = New ToolsDataList()
@@ -146,7 +145,7 @@ Namespace Brivelin.Plugins.Projektverwaltung
             catToolData.CategoryTools.Add(toolData)
             Dim toolData5 As New ToolsData(Guid5)
             toolData5.ToolName = "DIN 4108 - Beiblatt 2"
-            toolData5.ToolType = ToolsData.TypeOfTool.simpleTool
+            toolData5.ToolType = ToolsData.TypeOfTool.Simple
             toolData5.ToolImageIndex = ImageBB2
             toolData5.ToolTipText = toolData5.ToolName
             toolData5.SubOrHowTools = New ToolsDataList()

@@ -34,7 +34,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
         public BaseFenceProperties(System.Type type, int subType, bool createDefaultMaterials)
             : base(type, subType, createDefaultMaterials)
         {
-            objFile = Path.Combine(GlobalConfig.CatalogPath, "Objects\\Aussen\\Garten\\Zaeune\\Zaun1.cyg");
+            objFile = System.IO.Path.Combine(GlobalConfig.CatalogPath, "Objects\\Aussen\\Garten\\Zaeune\\Zaun1.cyg");
             minHeight = height;
             WithHandrail = false;
         }

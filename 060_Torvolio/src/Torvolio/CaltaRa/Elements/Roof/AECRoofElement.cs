@@ -202,7 +202,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 bool showCladdingTypeVisible = false;
                 // For a subtype whose base type name contains BaseRoofShape, its first flag sets
                 // principal-surface visibility. The per-object check runs only when that is false.
-                foreach (VisibilitySubType subType in viewMan.ViewVisibilities.ExcludedSubTypes)
+                foreach (Torvolio.CyCore.Collections.VisibilitySubType subType in viewMan.ViewVisibilities.ExcludedSubTypes)
                 {
                     if (subType.BaseObjectType.ToString().Contains("BaseRoofShape"))
                     {
@@ -1175,7 +1175,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 Matrix34 invMat = Matrix34.Invert(m);
 
                 // create new triangles for the outer points
-                Poly3List list = Torvolio.CyVisu.Tesselator.Tesselate(poly);
+                Triangle3List list = Torvolio.CyVisu.Tesselator.Tesselate(poly);
                 foreach (Triangle3 tri in list)
                 {
                     Poly3 newPoly = new Poly3();

@@ -559,7 +559,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		{
 			try
 			{
-				return dormerShape.__n4f77d11fac5f6be3d210f411(distance);
+				return dormerShape._moveDormerZ(distance);
 			}
 			catch (Exception e)
 			{
@@ -861,7 +861,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		/// On a picked preview solid, finds its section's index in the previewed dormer, selects
 		/// that section's dialog page when present, highlights its material and redraws.
 		/// </summary>
-		internal override void __n889ffe084eb7c7f495d224df(object sender, IObjectPickedEventArgs args)
+		internal override void Preview3D_ObjectPicked(object sender, IObjectPickedEventArgs args)
 		{
 			try
 			{
@@ -900,7 +900,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 		}
 
-		internal override void __n72e6436adfda0a8c31dd790e(object sender, IObjectPickedEventArgs args)
+		internal override void Preview3D_ObjectClicked(object sender, IObjectPickedEventArgs args)
 		{
 		}
 	}

@@ -557,7 +557,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 }
             }
 
-            RoofCreaseBase fCrease = csFront.GetCrease(0);
+            CyRoofCreaseBase fCrease = csFront.GetCrease(0);
             fCrease.Width = usedWidth;
 
             CyDormerSection csLeft = new CyDormerSection(new Line3(secFrontLine.p1 + new Vector3(dirRadius), new Vector3(secFrontLine.p1)), dormerParentSection, dormerIndex);

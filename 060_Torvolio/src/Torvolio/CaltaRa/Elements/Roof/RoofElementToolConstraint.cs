@@ -319,7 +319,7 @@ public class RoofElementToolConstraint : ToolConstraint
 			{
 				Plane polygonPlane = item2.GetPolygonPlane();
 				IntersectionResult intersectionResult = polygonPlane.Intersection(ray);
-				if (intersectionResult.IsIntersecting && item2.IsPointInside(intersectionResult.Intersection3, includeEdges: true, findMinimalArea: true))
+				if (intersectionResult.IsIntersecting && item2.IsPointInside(intersectionResult.Intersection3, true, true))
 				{
 					// The plane is stored on the polygon so AdjustPointHeight can read it without
 					// recomputing it.
@@ -393,7 +393,7 @@ public class RoofElementToolConstraint : ToolConstraint
 				// width.
 				line.Extend(100.0, 100.0);
 				// Only the first clipped segment is used when the outline yields several.
-				Line2List line2List = new Poly2(insertionSurface, AxisType.Y).CreateClippedLines(line, growable: true);
+				Line2List line2List = new Poly2(insertionSurface, AxisType.Y).CreateClippedLines(line, true);
 				if (line2List.Count > 0)
 				{
 					constraintLine = new Line3(intersectionResult.IntersectionLine);

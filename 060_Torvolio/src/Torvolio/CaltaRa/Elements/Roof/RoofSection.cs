@@ -632,7 +632,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
             {
                 // The parent's style is cloned and its section list emptied, so the new roof has
                 // only the cloned section.
-                RoofStyleProperties localStyleProps = parentRoof.Properties[(int)RoofProperties.RoofStyle] as RoofStyleProperties;
+                RoofStyleProperties localStyleProps = parentRoof.Properties[0] as RoofStyleProperties;
                 if (localStyleProps != null)
                 {
                     styleProps = localStyleProps.Clone() as RoofStyleProperties;

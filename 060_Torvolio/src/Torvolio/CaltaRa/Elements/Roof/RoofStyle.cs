@@ -149,7 +149,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		/// </summary>
 		public void CreatePreviewObject()
 		{
-			if (PropertyControl != null)
+			if (Preview3D != null)
 			{
 				if (PreviewObject == null)
 				{
@@ -158,35 +158,35 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
 					// The element is stored on the control's Tag so picking in the preview can
 					// find the roof again.
-					PropertyControl.Tag = PreviewObject;
+					Preview3D.Tag = PreviewObject;
 				}
 
-				PropertyControl.Scene.ClearScene();
-				PropertyControl.Scene.AddObject(((AECRoofElement)PreviewObject).CreateVisualizationObject());
-				PropertyControl.ShowAll();
+				Preview3D.Scene.ClearScene();
+				Preview3D.Scene.AddObject(((AECRoofElement)PreviewObject).CreateVisualizationObject());
+				Preview3D.ShowAll();
 			}
 		}
 
 		public void UpdatePreviewObject(CyDialogChangeEventArgs eventArgs)
 		{
-			if (PropertyControl != null)
+			if (Preview3D != null)
 			{
 				if (PreviewObject == null)
 				{
 					// A newly created preview object is shown without ApplyDataToObject, as the
 					// constructor already takes this style's data.
 					PreviewObject = new BaseRoof(this, true);
-					PropertyControl.Tag = PreviewObject;
+					Preview3D.Tag = PreviewObject;
 				}
 				else
 				{
 					((AECRoofElement)PreviewObject).ApplyDataToObject(this, eventArgs);
 				}
 
-				PropertyControl.Scene.ClearScene();
-				PropertyControl.Scene.AddObject(((AECRoofElement)PreviewObject).CreateVisualizationObject());
+				Preview3D.Scene.ClearScene();
+				Preview3D.Scene.AddObject(((AECRoofElement)PreviewObject).CreateVisualizationObject());
 
-				PropertyControl.Refresh();
+				Preview3D.Refresh();
 			}
 		}
 
@@ -234,7 +234,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 		}
 
-		internal override void preview_ObjectPicked(object sender, Torvolio.Preview.IObjectPickedEventArgs e)
+		internal override void Preview3D_ObjectPicked(object sender, Torvolio.Preview.IObjectPickedEventArgs e)
 		{
 			try
 			{

@@ -80,7 +80,7 @@ namespace Torvolio.CaltaRa.Elements.Stair
         /// <summary>
         /// This label never offers snap points.
         /// </summary>
-        public override SnapOptions SnapOptions
+        public SnapOptions SnapOptions
         {
             get { return SnapOptions.None; }
         }

@@ -138,7 +138,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 Torvolio.CyMath.Vector2 actPt = null;
                 // Collects border points until GetClippedBorderPoints reports no more; an empty
                 // list makes points3DList[0] throw, which ends in the exception below.
-                for (int ii = 0; bBorder.GetClippedBorderPoints(ii, xStart, xEnd, ref actPt); ii++)
+                for (int ii = 0; bBorder.NextPosition(ii, xStart, xEnd, ref actPt); ii++)
                 {
                     points2DList.Add(actPt);
                 }

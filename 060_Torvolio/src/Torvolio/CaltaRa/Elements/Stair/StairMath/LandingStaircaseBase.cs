@@ -120,7 +120,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                     double endLeft = 0;
                     double startRight = 0;
                     double endRight = 0;
-                    element.GetBorderRange(pLeft, pRight,
+                    element.GetAbsBorderValues(pLeft, pRight,
                         out startLeft, out endLeft,
                         out startRight, out endRight);
                     // Wooden mode is written into the shared rail properties here, so it stays set
@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                         if (mProps.HandrailLeft.Handrail)
                         {
                             CySolid.Collections.SolidCollList temp =
-                                element.CreateHandrailAndFootrail(startLeft, endLeft, pLeft,
+                                element.CreateHandOrFoodrailSolid(startLeft, endLeft, pLeft,
                                 mProps.HandrailLeft, true);
                             solids.AddRange(temp);
                         }
@@ -139,7 +139,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                         if (!mProps.HandrailLeft.WoodenHandrail && mProps.HandrailLeft.Foodrail)
                         {
                             CySolid.Collections.SolidCollList temp =
-                                element.CreateHandrailAndFootrail(startLeft, endLeft, pLeft,
+                                element.CreateHandOrFoodrailSolid(startLeft, endLeft, pLeft,
                                 mProps.HandrailLeft, false);
                             solids.AddRange(temp);
                         }
@@ -152,7 +152,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                         points.Add(new CyMath.Vector2(startLeft, levelZ));
                         points.Add(new CyMath.Vector2(endLeft, levelZ));
                         CySolid.Collections.SolidCollList temp1 =
-                            CreateRailingSolids(true, mProps.HandrailLeft, pLeft, points);
+                            CreateStaves(true, mProps.HandrailLeft, pLeft, points);
                         solids.AddRange(temp1);
                     }
 
@@ -162,14 +162,14 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                         if (mProps.HandrailRight.Handrail)
                         {
                             CySolid.Collections.SolidCollList temp =
-                                element.CreateHandrailAndFootrail(startRight, endRight, pRight,
+                                element.CreateHandOrFoodrailSolid(startRight, endRight, pRight,
                                 mProps.HandrailRight, true);
                             solids.AddRange(temp);
                         }
                         if (!mProps.HandrailRight.WoodenHandrail && mProps.HandrailRight.Foodrail)
                         {
                             CySolid.Collections.SolidCollList temp =
-                                element.CreateHandrailAndFootrail(startRight, endRight, pRight,
+                                element.CreateHandOrFoodrailSolid(startRight, endRight, pRight,
                                 mProps.HandrailRight, false);
                             solids.AddRange(temp);
                         }
@@ -180,7 +180,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                         points.Add(new CyMath.Vector2(startRight, levelZ));
                         points.Add(new CyMath.Vector2(endRight, levelZ));
                         CySolid.Collections.SolidCollList temp1 =
-                            CreateRailingSolids(false, mProps.HandrailRight, pRight, points);
+                            CreateStaves(false, mProps.HandrailRight, pRight, points);
                         solids.AddRange(temp1);
                     }
                 }
@@ -565,7 +565,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 
                     if (stair.CreateCurves(true, true))
                     {
-                        stair.ComputeSteps();
+                        stair.ComputeDivision();
                         if (!stair.ProjectingTheDisorationEdgesToTheBorder())
                             return false;
                     }
@@ -610,10 +610,10 @@ double len, out int cntSteps, out double heightStep, out double going)
         /// </summary>
         public override CySolid.Collections.SolidCollList CreateSolids()
         {
-            mProps.UpdateDependentValues();
+            mProps.SetMaterial();
             for (int i = 0; i < mFlightStairs.Length; i++)
             {
-                mFlightStairs[i].mProps.AdoptValuesFrom(mProps);
+                mFlightStairs[i].mProps.CopyMatIDsFrom(mProps);
             }
             return null;
         }
@@ -722,12 +722,12 @@ double len, out int cntSteps, out double heightStep, out double going)
 
                         CyMath.Vector2 intersectRef = new CyMath.Vector2();
 
-                        if (CurveBorderLeft.GetFirstIntersection(tempLeft, tempRight,
+                        if (CurveBorderLeft.Cut(tempLeft, tempRight,
                             ref dCLeft, ref intersectRef, 1e-08) < 0)
                         {
                             return null;
                         }
-                        if (CurveBorderRight.GetFirstIntersection(tempLeft, tempRight,
+                        if (CurveBorderRight.Cut(tempLeft, tempRight,
                             ref dCRight, ref intersectRef, 1e-08) < 0)
                         {
                             return null;
@@ -752,7 +752,7 @@ double len, out int cntSteps, out double heightStep, out double going)
                         double start = 0;
                         double end = 0;
 
-                        if (ele.GetBorderRange(CurveBorderLeft, CurveBorderRight,
+                        if (ele.GetAbsBorderValues(CurveBorderLeft, CurveBorderRight,
                             out dCLeft, out dCRight, out start, out end))
                         {
                             // Unlike the step case, both values come from the left-border range of

@@ -265,6 +265,19 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					rElement.Prev = mElements[j - 1];
 			}
 		}
+		/// <summary>
+		/// Lays the elements end to end again: each starts where the one before ends, and the
+		/// curve length becomes the sum of their lengths.
+		/// </summary>
+		internal void ComputePosition()
+		{
+			mLength = 0;
+			foreach (CurveBaseEle element in mElements)
+			{
+				element.SetStartX(mLength);
+				mLength = mLength + element.GetElemLenght();
+			}
+		}
 		//
 		// copy a source curve to this instance
 		//

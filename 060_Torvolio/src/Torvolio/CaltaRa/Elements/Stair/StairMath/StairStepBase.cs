@@ -56,12 +56,12 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 Poly2 newPoly = new Poly2();
 
                 Vector2 point = null;
-                for (int i = 0; left.GetPointOnCurve(i, dStartPosLeft, dEndDistanceLeft, ref point); i++)
+                for (int i = 0; left.NextPosition(i, dStartPosLeft, dEndDistanceLeft, ref point); i++)
                 {
                     newPoly.Points.Add(point);
                 }
                 Poly2 newPolyOnRight = new Poly2();
-                for (int i = 0; right.GetPointOnCurve(i, dStartPosRight, dEndDistanceRight, ref point); i++)
+                for (int i = 0; right.NextPosition(i, dStartPosRight, dEndDistanceRight, ref point); i++)
                 {
                     newPolyOnRight.Points.Add(point);
                 }

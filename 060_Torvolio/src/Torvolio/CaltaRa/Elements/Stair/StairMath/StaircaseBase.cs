@@ -27,6 +27,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		internal double mBorderDistanceLeft;
 		internal double mBorderDistanceRight;
 		internal double mXOffset;
+		/// <summary>Where a landing stair's flight starts on the landing stair's walking line.</summary>
+		internal double mStartOffset;
 		internal StaircaseDisoration mDisoration;
 		internal eFlightEndTyp mFlightEndTyp;
 		internal bool mOption;
@@ -1326,7 +1328,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					Line2Dl bezierLine = new Line2Dl(vector2List[i - 1], vector2List[i]);
 					bezierLines.Add(bezierLine);
 				}
-				if (StairCurve.HasCrossing(bezierLines))
+				if (StairCurve.HasCollisions(bezierLines))
 				{
 					throw new BaseArgumentException(ResourceHelper.GetString("ErrStairCurveCrossing"));
 				}
@@ -1338,7 +1340,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				}
 				for (int k = 0; k < bezierLines.Count - 1; k++)
 				{
-					if (!stairCurve.FitsArc(array[k], bezierLines[k], bezierLines[k + 1]))
+					if (!stairCurve.FilletLines(array[k], bezierLines[k], bezierLines[k + 1]))
 					{
 						array[k] = 0.0;
 					}
@@ -1410,7 +1412,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 				{
 					return false;
 				}
-				if (StairCurve.HasCrossing(bezierLines))
+				if (StairCurve.HasCollisions(bezierLines))
 				{
 					return false;
 				}
@@ -1492,7 +1494,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 							{
 								aLine2 = new Line2Dl(connectLines[l + 1]);
 							}
-							if (RSE.FitsArc(aLine, aLine2) && RSE.SetArc(num2, aLine, aLine2))
+							if (RSE.FilletLines(aLine, aLine2) && RSE.SetArc(num2, aLine, aLine2))
 							{
 								num2++;
 							}

@@ -138,7 +138,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
         {
             try
             {
-                if (!cfe)
+                if (!IsLandingFlight)
                 {
                     mProps.SetMaterial();
                 }
@@ -153,7 +153,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
                 {
                     return null;
                 }
-                l flightBuilder = new l(this);
+                CarpetProfile flightBuilder = new CarpetProfile(this);
                 SolidCollList output;
                 Solid solid = flightBuilder.CreateStairSolid(mProps._idIron1, out output);
                 // The body is made level with the step tops, so it is lowered by the board
