@@ -2,7 +2,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Graphics2D;
-using Torvolio.CyCore.PlaneOperations;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;

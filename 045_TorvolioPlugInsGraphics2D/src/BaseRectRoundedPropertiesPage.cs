@@ -10,7 +10,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 
 
 namespace Torvolio.PlugIns.Graphics2D

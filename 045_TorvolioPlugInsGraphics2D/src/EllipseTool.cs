@@ -5,7 +5,6 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath;
-using Torvolio.CyMath.CyMath2D.Functions;
 using Torvolio.CyCore.Collections;
 
 namespace Torvolio.PlugIns.Graphics2D

@@ -7,7 +7,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Dialogs;
-using Torvolio.CyGUI.Themes;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
@@ -15,8 +14,6 @@ using Torvolio.PrilaZo;
 
 using Torvolio.CyPlugIn;
 using Torvolio.CyCore;
-using Torvolio.CyCore.ViewMaps;
-using Torvolio.CyCore.Drawables;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Graphics2D;
 

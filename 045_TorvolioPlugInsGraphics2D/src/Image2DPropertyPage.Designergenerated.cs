@@ -1,6 +1,4 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.BaseProps;
-using Torvolio.CyCore.Datum;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;

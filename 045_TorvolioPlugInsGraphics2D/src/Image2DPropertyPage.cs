@@ -1,9 +1,6 @@
 using System;
 using System.Linq;
-using Torvolio.CyCore.Datum;
 using Torvolio.CyMath;
-using Torvolio.CyCore.BaseProps;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyGUI;

@@ -1,5 +1,4 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.BaseProps;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Hatchures;

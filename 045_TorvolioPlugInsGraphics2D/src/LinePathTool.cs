@@ -1,7 +1,5 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.BaseProps;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyGUI;
@@ -9,7 +7,6 @@ using Torvolio.CyMath;
 using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Tracking;
 
 namespace Torvolio.PlugIns.Graphics2D
 {

@@ -4,7 +4,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Graphics2D;
-using Torvolio.CyCore.Snap;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;

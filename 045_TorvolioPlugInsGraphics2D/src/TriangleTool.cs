@@ -1,8 +1,5 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.Datum;
-using Torvolio.CyCore.BaseProps;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyGUI;
@@ -11,7 +8,6 @@ using Torvolio.CyMath.Geo3D;
 using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Tracking;
 using System;
 
 namespace Torvolio.PlugIns.Graphics2D

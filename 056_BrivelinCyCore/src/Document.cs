@@ -1552,7 +1552,7 @@ namespace Torvolio.CyCore
 			this.viewManContainer.Remove(viewMan);
 			}
 
-		public void ViewManInsert(BaseObject baseObject, bool updateOnly)
+		public void ViewManInsert(BaseObject baseObject, bool updateOnly = false)
 			{
 			this.ViewManInsert(baseObject, updateOnly, null);
 			}
@@ -1619,7 +1619,7 @@ namespace Torvolio.CyCore
 				}
 			}
 
-		public void ViewManRemove(BaseObject baseObject, bool updateOnly)
+		public void ViewManRemove(BaseObject baseObject, bool updateOnly = false)
 			{
 			this.ViewManRemove(baseObject, updateOnly, null);
 			}
@@ -1682,7 +1682,7 @@ namespace Torvolio.CyCore
 		/// Does nothing while the view managers are enabled, so an unmatched call does no harm.
 		/// immediateUpdate is passed on to every view manager.
 		/// </summary>
-		public void EnableAllViewMans(bool immediateUpdate)
+		public void EnableAllViewMans(bool immediateUpdate = true)
 			{
 			if (!this.viewMansEnabled)
 				{

@@ -7,7 +7,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyCore.Graphics2D;
-using Torvolio.CyCore.SnapData;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyGUI;
 using Torvolio.PrilaZo;

@@ -34,11 +34,11 @@ namespace Torvolio.CyCore.Cursors
       {
         viewMap.WCtoDC (point);
 
-        if (tool is Tools.ToolMirrow)
+        if (tool is Tools.ToolMirrow || tool is Tools.ToolMirror)
         {
           Tools.ToolMirrow tl = tool as Tools.ToolMirrow;
 
-          Matrix4 mirrowMatrix = tl.GetMirrowMatrix (point);
+          Matrix4 mirrowMatrix = tl != null ? tl.GetMirrowMatrix (point) : ((Tools.ToolMirror)tool).GetMirrorMatrix (point);
 
           // The source outline is built only once, on the first draw, and kept in Lines3D; later
           // draws only apply the mirror matrix of the current point again.

@@ -51,6 +51,8 @@ namespace Torvolio.CyCore.Graphics3D
 			{
 				hitObject.Document.ReplaceMaterialOnBaseObject(hitObject, material, editedMaterial, args.HitPosition, null, null, true);
 			}
+			// the element's material took the values (the undo entry keeps its own copy)
+			SceneManager.DisposeMaterial(editedMaterial);
 			return Result.Done;
 		}
 	}

@@ -66,5 +66,15 @@ namespace Torvolio.CyCore.Graphics3D
 			}
 			return Result.GoOn;
 		}
+
+		public override void OnDeactivate(Result result)
+		{
+			base.OnDeactivate(result);
+			if (this.sourceMaterial != null)
+			{
+				SceneManager.DisposeMaterial(this.sourceMaterial);
+				this.sourceMaterial = null;
+			}
+		}
 	}
 }

@@ -685,7 +685,7 @@ namespace Torvolio.CaltaRa.Elements
 					this.tempParentRoof = null;
 
 					//Register dormer as child for later roof dormer update
-					ParentSection.DormerChildren.Add(this);
+					ParentSection.Dormers.Add(this);
 				}
 			}
 			catch (Exception e)
@@ -762,7 +762,7 @@ namespace Torvolio.CaltaRa.Elements
 			// dormer on that clone.
 			ParentSection = CreateClonedSectionWithOneSectionRoof(DormerProperties.ParentSection);
 			// clear all temp dormers
-			ParentSection.RoofDormers.Clear();
+			ParentSection.Dormers.Clear();
 
 			InitReferenceEdge(ParentSection.ReferenceEdge);
 			
@@ -799,7 +799,7 @@ namespace Torvolio.CaltaRa.Elements
 					dormerProps.ParentSection = ParentRoofTemporary.RoofProps.RoofSections[0];
 					
 					// clear dormer sections
-					dormerProps.ParentSection.RoofDormers.Clear();
+					dormerProps.ParentSection.Dormers.Clear();
 
 					// add instance to the section
 					dormerProps.ParentSection.AddDormer(this);
@@ -809,7 +809,7 @@ namespace Torvolio.CaltaRa.Elements
 					if (parentRoof != null)
 					{
 						var sourceSection = parentRoof.RoofProps.RoofSections[0];
-						sourceSection.RoofDormers.Clear();
+						sourceSection.Dormers.Clear();
 						sourceSection.AddDormer(this);
 
 						parentRoof.Rebuild();
@@ -1182,13 +1182,13 @@ namespace Torvolio.CaltaRa.Elements
 				ParentSection = parentSection;
 
 				// insert dormers, check roof dormers
-				if (ParentSection.RoofDormers.Contains(this))
+				if (ParentSection.Dormers.Contains(this))
 				{
 					sourceRoofProps.CopyValuesTo(parentRoof.Roof);
 					return parentRoof.Roof.ComputeRoof();
 				}
 
-				ParentSection.RoofDormers.Add(this);
+				ParentSection.Dormers.Add(this);
 
 				sourceRoofProps.CopyValuesTo(parentRoof.Roof);
 				// set all references to parents
@@ -1214,7 +1214,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			try
 			{
-				ParentSection.RoofDormers.Remove(this);
+				ParentSection.Dormers.Remove(this);
 				return true;
 			}
 			catch (Exception e)
@@ -1593,7 +1593,7 @@ namespace Torvolio.CaltaRa.Elements
 					if (foil != null)
 						return AECManager.GetStoryFromFoil(Document, foil);
 
-					return AECManager.GetStoryFromFoil(Document, objectFoilGuid);
+					return AECManager.GetStoryFromFoil(Document, FoilGuid);
 				}
 				catch (Exception e2)
 				{

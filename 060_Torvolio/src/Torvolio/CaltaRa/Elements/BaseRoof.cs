@@ -260,7 +260,7 @@ namespace Torvolio.CaltaRa.Elements
 			foreach (RoofSection section in RoofProps.RoofSections)
 			{
 				section.Dormers.Clear();
-				foreach (Guid guid in section.DormerGuids)
+				foreach (Guid guid in section.dormerGuids)
 				{
 					BaseDormer dormer = this.Document.FindBaseObjectByGuid (guid) as BaseDormer;
 					if (dormer != null)
@@ -272,7 +272,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				// The guids are needed only once, while references are being restored after
 				// loading; clearing them keeps a later call from adding the same dormers again.
-				section.DormerGuids.Clear();
+				section.dormerGuids.Clear();
 			}
 		}
 
@@ -581,7 +581,7 @@ namespace Torvolio.CaltaRa.Elements
                     {
                         return this.storyParent = AECManager.GetStoryFromFoil(this.Document, foil);
 					}
-					return this.storyParent = AECManager.GetStoryFromFoil(this.Document, this.objectFoilGuid);
+					return this.storyParent = AECManager.GetStoryFromFoil(this.Document, this.FoilGuid);
 				}
 				catch
 				{

@@ -62,7 +62,7 @@ namespace Torvolio.CaltaRa.Elements
         }
 
         public BaseStair(BaseStairProperties properties)
-            : base(null)
+            : base((Document)null)
         {
             this.objectProps.Add(properties);
             if (properties.InputPolygon == null || 
@@ -617,7 +617,7 @@ namespace Torvolio.CaltaRa.Elements
             Vector2 vector = new Vector2(properties.InputPolygon.Points[0]);
             Vector2 vector2 = new Vector2(properties.InputPolygon.Points[1]) - vector;
             vector2.Normalize();
-            vector += vector2 * base.arrowSize;
+            vector += vector2 * arrowSize;
             if (this.ParentStory != null)
             {
                 // The end point is pulled back by arrowSize along the last segment, so the level
@@ -628,7 +628,7 @@ namespace Torvolio.CaltaRa.Elements
                 Vector2 beforeEndPoint = new Vector2(properties.InputPolygon.Points[num - 1]);
                 vector2 = endPoint - beforeEndPoint;
                 vector2.Normalize();
-                endPoint -= vector2 * base.arrowSize;
+                endPoint -= vector2 * arrowSize;
                 BStory adjacentStory = ParentStory.Building.GetAdjacentStory(ParentStory, true);
                 // With a storey above, LevelEnd is the floor level above at the end point minus
                 // the floor level here at the start point. With no storey above, the whole storey
@@ -638,10 +638,10 @@ namespace Torvolio.CaltaRa.Elements
                     if (adjacentStory != null)
                     {
                         double num2 = 
-                            this.ParentStory.LevelAtPos(vector, StoryLevelType.FinishedFloorEvenWithoutRoom);
+                            this.ParentStory.LevelAtPos(vector, StoryLevelType.FinishedFloorEvenWithoutRoom, false);
                         double value = 
                             adjacentStory.LevelAtPos(
-                                endPoint, StoryLevelType.FinishedFloorEvenWithoutRoom);
+                                endPoint, StoryLevelType.FinishedFloorEvenWithoutRoom, false);
                         properties.LevelEnd = value - num2;
                     }
                     else
@@ -693,7 +693,7 @@ namespace Torvolio.CaltaRa.Elements
                     this._stairModel.CutStartAndEnd(solid, null);
                     double height = 
                         this.ParentStory.LevelAtPos(vector,
-                            StoryLevelType.FinishedFloorEvenWithoutRoom);
+                            StoryLevelType.FinishedFloorEvenWithoutRoom, false);
                     foreach (Solid solid2 in this.solids)
                     {
                         solid2.Translate(0.0, 0.0, height);
@@ -761,7 +761,7 @@ namespace Torvolio.CaltaRa.Elements
                     // The label is placed at the far end of the first walking line edge after
                     // extending it by 0.08. With no walking line, it falls back to the element
                     // origin.
-                    edge.Extend(0.08);
+                    edge.Extend(0.08, 0.08);
                     return new Vector3(edge.p1);
                 }
             }
@@ -861,7 +861,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             TextProperties properties = 
                 new TextProperties(typeof(BStairText));
-            properties.ReadDefaults(new CyDialogDefaultsEventArgs(properties));
+            properties.ReadDefaults(new CyDialogDefaultsEventArgs(properties, false));
             new BStairText(base.objectDocument, this, Application.ActiveView, 
                            properties);
             base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Modified, null);
@@ -1036,7 +1036,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
                 else
                 {
-                    _story = AECManager.GetStoryFromFoil(this.Document, objectFoilGuid);
+                    _story = AECManager.GetStoryFromFoil(this.Document, FoilGuid);
                 }
             }
             // Without a storey and a ceiling under the opening centre, no hole is made and

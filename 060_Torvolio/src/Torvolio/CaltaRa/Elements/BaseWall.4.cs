@@ -178,7 +178,7 @@ namespace Torvolio.CaltaRa.Elements
 						// wall. Every other parent notification is consumed here and goes no
 						// further.
 						if(eventArgs.Sender as BaseDormer!=null)
-						AECManager.ChangeElement(this);
+						AECManager.ChangeElement(this, false);
 						break;
 				}
 				return;
@@ -229,7 +229,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 						{
 							// The transferred child makes bpl false before the element is changed.
 							bpl=false;
-							AECManager.ChangeElement(this);
+							AECManager.ChangeElement(this, false);
 						}
 						break;
 				}

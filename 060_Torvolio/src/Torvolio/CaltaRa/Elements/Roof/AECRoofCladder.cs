@@ -707,7 +707,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
 		private PlanePN GetMiterPlane(RayXYZ first, RayXYZ second)
 		{
-			return roofElement.cqi(first, second);
+			return roofElement.TwoEdges2PN(first, second);
 		}
 
 		private void TrimGutterRay(RayXYZ ray, RayXYZArray rays, double tolerance)

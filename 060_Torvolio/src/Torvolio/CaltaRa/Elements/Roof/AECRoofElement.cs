@@ -874,7 +874,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 // The texture transforms are filled lazily the first time any node needs them.
                 if (roofProps.TextureTransformList.Count < 1)
                 {
-                    roofProps.InitTextureTransformList();
+                    roofProps.InitAllTransforms();
                 }
 
                 if (sceneNode.SolidMaterialIndex < roofProps.TextureTransformList.Count)
@@ -2322,7 +2322,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 {
                     NcTree ncTreeCornice = new NcTree();
                     RoofPrincipalCorniceDetails rpcd = new RoofPrincipalCorniceDetails(this);
-                    rpcd.CreateTree(ncTreeCornice.Root);
+                    rpcd.L_CreateDetails(ncTreeCornice.Root);
 
                     SolidObjCollection solidListCornice = ncTreeCornice.CreateSolids();
                     foreach (SolidObj solidObj in solidListCornice)

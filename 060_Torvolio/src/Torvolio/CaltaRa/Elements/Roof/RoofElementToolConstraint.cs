@@ -381,7 +381,7 @@ public class RoofElementToolConstraint : ToolConstraint
 		if (currentElement is BaseRoofWindow baseRoofWindow && insertionRoofCrease != null && insertionSurface != null && insertionSurface.PointCount > 2 && baseRoofWindow.RoofWindowProps.HeightPosition != 0)
 		{
 			double z = ((!(baseRoofWindow.Foil != null)) ? ownerTool.Foil.WorkingPlane.PlanePoint.z : baseRoofWindow.Foil.WorkingPlane.PlanePoint.z);
-			double num = baseRoofWindow.RoofWindowProps.GetHeightOffset(z);
+			double num = baseRoofWindow.RoofWindowProps.ElementHeight(z);
 			Plane plane = new Plane(Vector3.unitZ, num);
 			Plane polygonPlane = insertionSurface.GetPolygonPlane();
 			polygonPlane.Normal.Invert();

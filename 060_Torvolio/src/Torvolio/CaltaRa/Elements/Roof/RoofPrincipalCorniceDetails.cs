@@ -433,7 +433,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     rayRibbonB = new RayXYZ(true, pointB, edgeB);
                 }
 
-                return RoofElement.ConstructPlane(rayRibbonA, rayRibbonB);
+                return RoofElement.TwoEdges2PN(rayRibbonA, rayRibbonB);
             }
             catch (Exception e)
             {
@@ -688,7 +688,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 mainNode = mainNode.CreateLogicalNode("principalCornice");
 
                 if (RoofElement.aboveRaftersCaddingHelpElement == null)
-                    RoofElement.aboveRaftersCaddingHelpElement = new RoofSolidHelpElement(eRoofSolidTyp.AboveRafters, RoofElement.CreateRoofSolid(false, false), null, 0, true);
+                    RoofElement.aboveRaftersCaddingHelpElement = new RoofSolidHelpElement(eRoofSolidTyp.AboveRafters, RoofElement.CreateInverseRoofSolid(false, false), null, 0, true);
                 // The template used for subtraction is the solid above the rafters; it is built
                 // once and kept on the roof element.
                 MipNode = NcTree.CreateTemplateCySolid("DIFF", RoofElement.aboveRaftersCaddingHelpElement.theSolid);

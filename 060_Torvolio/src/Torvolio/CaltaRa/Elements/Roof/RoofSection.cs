@@ -685,7 +685,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			{
 				// References are prepared before ParentSection is set, and OnReconstructReferences
 				// runs after it.
-				rc.PrepareReferences();
+				rc.UpdateParentReferences();
 				// allot parents
 				rc.ParentSection = this;
 				rc.OnReconstructReferences();

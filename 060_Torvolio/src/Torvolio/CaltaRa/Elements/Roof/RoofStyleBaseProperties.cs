@@ -255,7 +255,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                             // Every entry in dormers is cast directly to BaseDormer, so any other
                             // IBaseObject type in that collection throws InvalidCastException.
                             BaseDormer dormer = (BaseDormer)baseObj;
-                            allSections.AddRange(dormer.bul());
+                            allSections.AddRange(dormer.RetrieveDormerSections());
                         }
                     }
                 }
@@ -294,9 +294,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     {
                         BaseDormer dormer = (BaseDormer)baseObj;
 
-                        // bug() is called on each dormer before its values are copied into the
+                        // InitReferenceEdge() is called on each dormer before its values are copied into the
                         // destination section.
-                        dormer.bug();
+                        dormer.InitReferenceEdge();
                         dormer.CopyValuesToCyRoof(destrs, destination, nIndex++);
                     }
                 }
