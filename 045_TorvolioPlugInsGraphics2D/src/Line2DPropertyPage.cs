@@ -59,7 +59,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 
 	private View2DControl view2DControl;
 
-	private FilePicker pickSymbol;
+	private Torvolio.WelneRel.Controls.FilePicker pickSymbol;
 
 	private Label label4;
 
@@ -445,7 +445,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numSymbolWidth = new Torvolio.CyGUI.Controls.NumericEditor();
 		label2 = new System.Windows.Forms.Label();
 		view2DControl = new Torvolio.CyCore.V2D.View2DControl();
-		pickSymbol = new Torvolio.CyGUI.Controls.FilePicker();
+		pickSymbol = new Torvolio.WelneRel.Controls.FilePicker();
 		label4 = new System.Windows.Forms.Label();
 		grpArrows = new System.Windows.Forms.GroupBox();
 		chkArrowAtAllStartPoints = new System.Windows.Forms.CheckBox();

@@ -649,6 +649,24 @@ namespace Torvolio.CyCore
 		public static event EventHandler AppInitialized;
 
 		/// <summary>
+		/// Raised by <see cref="ShowHtmlHelp"/>; the help plug-in shows the entry of the id.
+		/// </summary>
+		public static event HtmlHelpEventHandler HtmlHelpRequest;
+
+		/// <summary>
+		/// Asks for the help entry of a command (the key of its button or tool); nothing is
+		/// shown when no help plug-in listens or it holds no entry for the id.
+		/// </summary>
+		public static void ShowHtmlHelp(string id, bool contextHelp)
+		{
+			HtmlHelpEventHandler handler = HtmlHelpRequest;
+			if (handler != null && !string.IsNullOrEmpty(id))
+			{
+				handler(new HtmlHelpEventHandlerArgs(id, contextHelp));
+			}
+		}
+
+		/// <summary>
 		/// Called by the main window at the end of the start: raises <see cref="AppInitialized"/>.
 		/// </summary>
 		public static void OnAppInitialized()

@@ -138,7 +138,7 @@ namespace Torvolio.CyCore
 		/// <summary>
 		/// Releases the solids and empties them and their face polygons.
 		/// </summary>
-		protected void ClearSolidGeometry()
+		public void ClearSolidGeometry()
 		{
 			if (this.solids != null)
 			{

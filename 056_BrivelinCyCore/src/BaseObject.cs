@@ -107,7 +107,7 @@ namespace Torvolio.CyCore
 		/// The identity of the last foil the object was on (it finds the foil again when a removed
 		/// object is inserted again).
 		/// </summary>
-		internal Guid objectFoilGuid;
+		protected internal Guid objectFoilGuid;
 
 		#endregion
 
@@ -404,6 +404,24 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// Drops the reference to the object; with removeBackReference false the object keeps this
+		/// object among its referencing objects (it still tells it of its changes).
+		/// </summary>
+		public virtual void RemoveReferenceTo(BaseObject baseObject, bool removeBackReference)
+		{
+			if (baseObject == null)
+			{
+				return;
+			}
+
+			this.referencedObjects.Remove(baseObject);
+			if (removeBackReference)
+			{
+				baseObject.referencingObjects.Remove(this);
+			}
+		}
+
+		/// <summary>
 		/// Drops every reference from and to this object.
 		/// </summary>
 		public virtual void DetachReferences()
@@ -514,6 +532,11 @@ namespace Torvolio.CyCore
 		{
 			BaseObjectEventArgs eventArgs = new BaseObjectEventArgs(this, description, data, reactive);
 			this.UpdateModified(eventArgs);
+		}
+
+		public void FireBaseObjectModifiedEvent(BaseObjectEventDescription description)
+		{
+			this.FireBaseObjectModifiedEvent(description, null, false);
 		}
 
 		public void FireBaseObjectModifiedEvent(BaseObjectEventDescription description, object data)

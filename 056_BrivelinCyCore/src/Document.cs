@@ -3405,6 +3405,22 @@ namespace Torvolio.CyCore
 				}
 			}
 
+		/// <summary>
+		/// Starts the mirror tool on the selection: at an axis given by two points (atAxis) or at
+		/// a parallel to it through the centre of the first object; createCopy keeps the objects
+		/// and mirrors copies of them.
+		/// </summary>
+		public void MirrorSelection(IView activeView, bool atAxis, bool createCopy = false)
+			{
+			if (activeView == null || this.selectedObjects.Count == 0)
+				{
+				return;
+				}
+
+			Tool tool = new ToolMirror(activeView.ViewMap, this, activeView.ActiveFoil, null, atAxis, createCopy);
+			this.ToolStack.Push(tool, true);
+			}
+
 		public void cmdRotateSelection(IView activeView, Util.AxisType axis, bool withReferencePoint)
 			{
 			if (activeView == null || activeView.ViewMap == null)

@@ -28,5 +28,13 @@ namespace Torvolio.CyCore
 		void Mirror(Torvolio.CyMath.Vector3 center, Torvolio.CyMath.Vector3 axis, bool createUndoEntry);
 
 		void Mirror(Torvolio.CyMath.Plane plane, bool createUndoEntry);
+
+		void Move(Torvolio.CyMath.Vector3 translation, bool createUndoEntry);
+
+		void Rotate(Torvolio.CyMath.Vector3 center, Torvolio.CyMath.Vector3 axis, double angle, bool createUndoEntry);
+
+		void Transform(Torvolio.CyMath.Matrix4 matrix, bool createUndoEntry);
+
+		Collections.BasePropertiesCollList Properties { get; }
 	}
 }

@@ -24,6 +24,10 @@ namespace Torvolio.CyCore
 
 		void CloseView(IView view);
 
+		/// <summary>Shows a plug-in's own (non-document) view among the main window's views; a view
+		/// already held is brought to the front instead of being added again.</summary>
+		void AddCustomView(CyBaseChild childView);
+
 		PrintDocument PrintDocument { get; }
 
 		bool IsApplicationClosing { get; }

@@ -1,14 +1,8 @@
 Imports Torvolio.CyCore
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
-Imports Torvolio.CyCore.Forms
-Imports Torvolio.CyCore.Forms.Dialogs
-Imports Torvolio.CyGUI.Forms.Dialogs
 Imports Torvolio.CyGUI
 Imports Torvolio.CyGUI.Drawing
-Imports Torvolio.CyGUI.Primitives
-Imports Torvolio.CyGUI.Graphics
-Imports Torvolio.CyMath.Geo2D.Poly2Op
 Imports Brivelin.PlugIns.PsiTherm
 Imports Torvolio.CyPlugIn
 Imports Microsoft.VisualBasic.Compatibility

@@ -2,12 +2,9 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Torvolio.CyCore
-Imports Torvolio.CyCore.Nodes
 Imports Torvolio.CyGUI
 Imports Torvolio.CyGUI.Drawing
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.PlugIns.C1Class
-Imports Brivelin.PlugIns.PsiTherm.PsiDetail
 Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials
 

@@ -1,7 +1,5 @@
-Imports Brivelin.Plugins.BauteilAssistent.GUI
 
 Imports Torvolio.PrilaZo
-Imports Torvolio.PrilaZo.Base.Algebra
 Imports Torvolio.CyCore
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
@@ -11,7 +9,6 @@ Imports Torvolio.CyGUI.Drawing
 
 Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials
-Imports Torvolio.CaltaRa.Wufi
 
 Imports Brivelin.PlugIns.PsiTherm
 

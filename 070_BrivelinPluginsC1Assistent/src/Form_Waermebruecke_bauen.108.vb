@@ -1,5 +1,4 @@
 Imports System.Drawing.Imaging
-Imports Torvolio.CyGUI.WinForms
 Imports System.Math
 Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials

@@ -5,8 +5,6 @@ Imports Torvolio.PrilaZo
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Torvolio.CyGUI
-Imports Torvolio.CyGUI.DotNetBar
-Imports Torvolio.CyGUI.Gauss
 Imports Torvolio.CyGUI.Drawing
 Imports Torvolio.CyPlugIn
 Imports Brivelin.PlugIns

@@ -1,12 +1,10 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Torvolio.PrilaZo.Reg_Key_Benutzer
 Imports Torvolio.PrilaZo
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports CyCore = Torvolio.CyCore
 Imports CyGUI = Torvolio.CyGUI
 Imports psitherm = Brivelin.PlugIns.PsiTherm
-Imports psitherm_Points = Brivelin.PlugIns.PsiTherm.Points
 Imports CyAEC = Torvolio.CaltaRa
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -10,8 +10,6 @@ Imports Torvolio.CyGUI.Drawing
 Imports Torvolio.CyCore
 Imports Torvolio.CyPlugIn
 Imports Torvolio.CaltaRa
-Imports Torvolio.CaltaRa.Geometry
-Imports Torvolio.CaltaRa.GraphicObjects
 Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm
 

@@ -8,7 +8,6 @@ Imports Torvolio.CyCore.Application
 Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials
 Imports Torvolio.CyGUI.Drawing
-Imports Torvolio.CyGUI.Convert
 Imports Brivelin.PlugIns.PsiTherm
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -8,9 +8,7 @@ Imports Brivelin.PlugIns.PsiTherm
 
 Imports System.io
 Imports System.Math
-Imports DevComponents.DotNetBar.TabStrip
 Imports Torvolio.CyGUI.Controls
-Imports Torvolio.CyCore.Commands
 Imports DevComponents.DotNetBar
 Imports DevComponents.DotNetBar.Controls
 Imports Microsoft.VisualBasic.Compatibility.VB6

@@ -5,7 +5,6 @@ Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.PlugIns.PsiTherm
 Imports Torvolio.CyCore
-Imports Torvolio.CyCore.Layer
 Imports Torvolio.CyCore.Text
 Imports Torvolio.CyCore.Document
 Imports Torvolio.CyCore.Measurement

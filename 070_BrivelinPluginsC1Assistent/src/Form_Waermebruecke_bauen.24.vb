@@ -1,4 +1,3 @@
-Imports Brivelin.Misc
 Imports Torvolio.CaltaRa
 Imports Torvolio.CyGUI
 Imports Torvolio.CyGUI.Drawing

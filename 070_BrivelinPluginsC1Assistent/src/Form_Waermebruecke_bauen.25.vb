@@ -2,17 +2,9 @@ Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Torvolio.CyCore
 Imports Torvolio.CaltaRa
-Imports Brivelin.CyImaging
-Imports Brivelin.CyImaging.Geometry
-Imports Torvolio.CyGUI.Frames
-Imports Torvolio.CyGUI.Design
 Imports Torvolio.CyGUI.Drawing
 Imports Torvolio.PrilaZo
-Imports Brivelin.ModLib
-Imports Brivelin.ModLib.ModFunctions
-Imports Brivelin.PlugIns.CyParam
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.PlugIns.PsiTherm.DetailElementExtension
 Imports System.Math
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 

@@ -7,13 +7,10 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
 Imports Torvolio.CyGUI
 Imports Torvolio.CyCore
 Imports Torvolio.CyMath
-Imports Brivelin.PsiTherm
 
 
 Imports DevComponents.DotNetBar
-Imports DevComponents.Editors
 Imports DevComponents.AdvTree
-Imports DevComponents.Tree
 
 Imports Torvolio.CaltaRa.Materials
 

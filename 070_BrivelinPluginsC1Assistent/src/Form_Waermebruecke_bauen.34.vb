@@ -1,7 +1,6 @@
 Option Explicit On
 Imports Torvolio.PrilaZo
 Imports Torvolio.CyMath
-Imports Brivelin.PsiTherm
 Imports Torvolio.CaltaRa
 Imports System.Resources
 

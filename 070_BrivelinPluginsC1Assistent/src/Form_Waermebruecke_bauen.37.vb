@@ -1,6 +1,4 @@
 Imports Torvolio.CaltaRa
-Imports Torvolio.CaltaRa.Database
-Imports Torvolio.CaltaRa.Components
 Imports Torvolio.CaltaRa.Materials
 Imports Torvolio.CyCore
 Imports Torvolio.CyMath

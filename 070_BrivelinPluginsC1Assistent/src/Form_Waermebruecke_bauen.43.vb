@@ -4,9 +4,7 @@ Imports Torvolio.CaltaRa.Materials
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Torvolio.CyGUI
-Imports Torvolio.CyGUI.GraphicElements
 Imports Torvolio.CyGUI.Drawing
-Imports Torvolio.CyGUI.WinForms
 Imports Brivelin.PlugIns.PsiTherm
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 

@@ -1,10 +1,7 @@
-Imports DevComponents.DotNetBar2
 Imports Torvolio.CyGUI
 Imports Torvolio.PrilaZo
 Imports Torvolio.CyMath
 Imports System.Math
-Imports Brivelin.Plugins.C1Assistent.Textkonstanten
-Imports DevComponents.Editors
 Imports DevComponents.AdvTree
 Imports Torvolio.CyPlugIn
 Partial Public Class Form_Waermebruecke_bauen

@@ -3,14 +3,11 @@ Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials
-Imports Torvolio.CaltaRa.CodeUtils
 Imports Torvolio.CyCore
 Imports Brivelin.PlugIns.PsiTherm
 Imports Torvolio.CyGUI
-Imports Torvolio.CyGUI.CoreRibbon
 Imports Torvolio.CyGUI.Controls
 Imports Torvolio.CyGUI.Drawing
-Imports Torvolio.CyPlugIn.Utils
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

@@ -4,7 +4,6 @@ Imports Torvolio.PrilaZo
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Brivelin.Plugins.PsiTherm
-Imports Torvolio.CaltaRa.WaP
 Imports Torvolio.CaltaRa.Materials
 Imports Torvolio.CyGUI.Drawing
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6

@@ -1,7 +1,3 @@
-Imports CyCore.Formulare
-Imports CyCore.Allgemein.ProjektverwaltungModul
-Imports CyCore.Allgemein.AuswertungModul
-Imports CyCore.Rechner.Wärmebrückenkatalog
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Public Class Form_Waermebruecke_bauen

@@ -4,14 +4,11 @@ Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports Torvolio.CyGUI
 Imports Torvolio.CyGUI.Drawing
-Imports Torvolio.CyGUI.Core
 Imports Torvolio.CyCore
 Imports Torvolio.CyCore.Application
 Imports Torvolio.CaltaRa.Materials
 Imports Torvolio.CaltaRa
 Imports Brivelin.PlugIns.PsiTherm
-Imports Brivelin.Plugins.Waermebruecke
-Imports Torvolio.CyCore.Dynamic.Collections.PropertyCollection
 Imports Microsoft.VisualBasic.Compatibility
 Imports Microsoft.Win32
 

@@ -1,13 +1,8 @@
 Imports Microsoft.VisualBasic.Compatibility
-Imports Torvolio.CyCore.HF_basic
-Imports Torvolio.CyMath.HF_Vector
 Imports Torvolio.CyCore
 Imports Torvolio.CyGUI
 Imports Torvolio.CyMath
 
-Imports Brivelin.PsiThermHeatFlow
-Imports Brivelin.PsiThermGeometry
-Imports Brivelin.PsiThermCalculation
 Imports Infragistics.Win.UltraWinGrid
 Imports System.Windows.Forms.ToolBar
 Imports System.Windows.Forms.ToolBarButton

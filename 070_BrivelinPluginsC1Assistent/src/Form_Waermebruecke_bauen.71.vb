@@ -1,4 +1,3 @@
-Imports CyAEC
 Imports Torvolio.CyMath
 Imports Torvolio.CyGUI
 Imports System.Media

@@ -16,7 +16,6 @@ Imports CyUtil = Torvolio.PrilaZo
 Imports CyAEC = Torvolio.CaltaRa
 
 Imports CyPsiTherm = Brivelin.PlugIns.PsiTherm
-Imports Torvolio.CyMath.Utility
 
 Partial Public Class Form_Waermebruecke_bauen
     Inherits System.Windows.Forms.Form

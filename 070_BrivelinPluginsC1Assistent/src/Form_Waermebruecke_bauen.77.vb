@@ -4,7 +4,6 @@ Imports Torvolio.CyCore
 Imports Torvolio.PrilaZo
 Imports Torvolio.CyGUI
 Imports Torvolio.CyGUI.Drawing
-Imports Torvolio.CyGUI.Drawing.Primitives
 Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials
 Imports Brivelin.PlugIns.PsiTherm

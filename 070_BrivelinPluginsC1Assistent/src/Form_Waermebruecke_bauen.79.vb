@@ -13,7 +13,6 @@ Imports Torvolio.CyMath.Geo2D
 
 Imports DevComponents.DotNetBar
 
-Imports Torvolio.PrilaZo.Math
 
 Imports Torvolio.CyCore
 Imports Brivelin.Plugins.PsiTherm

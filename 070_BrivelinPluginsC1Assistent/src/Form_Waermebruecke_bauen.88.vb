@@ -1,7 +1,6 @@
 Imports Brivelin
 Imports Torvolio.CyCore
 Imports Torvolio.CyMath
-Imports Torvolio.CyGUI.UI
 Imports Torvolio.CyGUI.Drawing
 Imports Torvolio.CyMath.Geo2D
 Imports Torvolio.CaltaRa

@@ -8,8 +8,6 @@ Imports Microsoft.VisualBasic.Compatibility
 Imports Torvolio.CyCore
 Imports Torvolio.PrilaZo
 Imports Torvolio.CyGUI.Drawing
-Imports Torvolio.CyGUI.TORVOLIOObject
-Imports Torvolio.CyGUI.Measure.Style
 Imports Torvolio.CyMath
 Imports Torvolio.CyMath.Geo2D
 Imports System.Drawing

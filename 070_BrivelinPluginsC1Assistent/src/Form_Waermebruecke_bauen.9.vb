@@ -1,4 +1,3 @@
-Imports Brivelin.PsiTherm
 Imports Torvolio.CyMath
 Imports System.Math
 Partial Public Class Form_Waermebruecke_bauen

@@ -3,9 +3,7 @@ Imports System.Drawing.Drawing2D
 
 Imports DevComponents.DotNetBar
 
-Imports Brivelin.PsiTherm.Detailkonstruktionen
 Imports Torvolio.CyMath
-Imports Brivelin.C1Assistent.Helfer
 
 
 Partial Public Class Form_Waermebruecke_bauen

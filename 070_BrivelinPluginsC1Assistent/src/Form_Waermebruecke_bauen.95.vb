@@ -3,7 +3,6 @@ Imports Torvolio.CyGUI
 Imports Torvolio.CyMath
 Imports Torvolio.PrilaZo
 Imports DevComponents.DotNetBar
-Imports DevComponents.Editors
 Imports DevComponents.DotNetBar.Controls
 Imports Torvolio.CyCore
 

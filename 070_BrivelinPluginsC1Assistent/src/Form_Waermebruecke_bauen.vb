@@ -2,11 +2,9 @@ Option Explicit On
 Option Strict On
 
 Imports System.Windows.Forms
-Imports Brivelin.AppCore
 
 
 Imports Torvolio.PrilaZo
-Imports Brivelin.PsiTherm
 Imports Torvolio.CyMath
 Imports Torvolio.CyCore
 Imports Torvolio.CyGUI

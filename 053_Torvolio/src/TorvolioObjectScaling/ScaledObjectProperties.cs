@@ -1,12 +1,10 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.Public;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Windows.Forms;
 using Torvolio.CyVisu.Files;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Windows.Forms;
 using Torvolio.PlugIns.Converter;
 using Torvolio.Preview;
 using System;

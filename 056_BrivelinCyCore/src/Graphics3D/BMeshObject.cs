@@ -32,7 +32,7 @@ namespace Torvolio.CyCore.Graphics3D
 	[Serializable()] 
 	public class BMeshObject : BConstructionalElement, IItemTextProvider
 	{
-        public static readonly LineProperties meshLineProps = new LineProperties(0.01f, Color.Black);
+        public static readonly LineProperties MeshLineProps = new LineProperties(0.01f, Color.Black);
 
         #region constructors
         /// <summary>
@@ -475,7 +475,7 @@ namespace Torvolio.CyCore.Graphics3D
                     this.visualizationObject,
                     this.visualizationObject.GetWorldPosition(),
                     viewMan.Transform.Inverse(),
-                    meshLineProps,
+                    MeshLineProps,
                     V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable,
                     viewMan.RepresentationFlags );
                 int id = objList.Add( mo );
@@ -534,7 +534,7 @@ namespace Torvolio.CyCore.Graphics3D
                     ((ViewManSection)viewMan).InsertMeshObject(
                         this,
                         visualizationObject,
-                        meshLineProps,
+                        MeshLineProps,
                         FillProperties.Empty,
                         V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable );
                     return;
@@ -545,7 +545,7 @@ namespace Torvolio.CyCore.Graphics3D
                     visualizationObject,
                     visualizationObject.GetWorldPosition(),
                     viewMatrix,
-                    meshLineProps,
+                    MeshLineProps,
                     V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable,
                     viewMan.RepresentationFlags );
                 viewMan.InsertV2DObject( this, mo );

@@ -6,17 +6,12 @@ using System.Linq;
 using System.Windows.Forms;
 
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.UnitsManager;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.ViewCategories;
-using Torvolio.CyCore.PathsManager;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.LicenseRegistration;
-using Torvolio.CyCore.NotificationService;
 
 using Torvolio.CyGUI;
-using Torvolio.CyGUI.TorvolioDialogs;
 
 using Torvolio.PrilaZo;
 

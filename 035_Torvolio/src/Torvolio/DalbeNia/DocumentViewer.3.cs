@@ -7,7 +7,6 @@ using System.Windows.Forms;
 
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Environs;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
@@ -16,7 +15,6 @@ using Torvolio.CyCore.ViewCategories;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinToolbars;
 using Infragistics.Win.UltraWinTree;
-using Torvolio.CyCore.GDIDrawingTools;
 
 namespace Torvolio.DalbeNia
 {

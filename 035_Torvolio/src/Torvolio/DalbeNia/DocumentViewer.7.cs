@@ -21,7 +21,6 @@ using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 
 using Torvolio.CyGUI;
-using Torvolio.CyGUI.UI;
 using Torvolio.CyGUI.Res;
 
 using Application = Torvolio.CyCore.Application;

@@ -15,7 +15,7 @@ namespace Torvolio.DalbeNia.ApartmentViews {
 
    using Point3 = System.Drawing.Point;
    using System.Windows.Forms;
-   using Torvolio.CyCore.Debug;
+   using ResourceHelper = Torvolio.DalbeNia.ResourceHelper;
 
    [Serializable]
    public class ApartmentView2D: BView2D {
@@ -37,7 +37,7 @@ namespace Torvolio.DalbeNia.ApartmentViews {
       /// </summary>
       public override void OnDeserializationFinished() {
          base.OnDeserializationFinished();
-         Form viewForm = this.view.ViewMap.ViewForm as Form;
+         Form viewForm = this.View.ViewMap.ViewForm as Form;
          if (viewForm != null) {
             viewForm.Icon = Icon.FromHandle(ResourceHelper.LoadBitmap("Apartment_16x16.bmp").GetHicon());
          }

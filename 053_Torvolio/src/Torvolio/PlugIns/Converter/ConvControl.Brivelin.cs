@@ -100,10 +100,10 @@ namespace Torvolio.PlugIns.Converter
 		private string strPathSelected = string.Empty;
 
 		/// <summary>Thread of the drawing execution</summary>
-		private CyUtil.Threading.ThreadBase ioThread = null;
+		private Torvolio.PrilaZo.Threading.ThreadBase ioThread = null;
 
 		/// <summary>IContinueFromCurrentStatusIoSink instance to start, stop, abort or pause the thread</summary>
-		private CyUtil.Threading.ThreadSink asyncSink = null;
+		private Torvolio.PrilaZo.Threading.ThreadSink asyncSink = null;
 
 		/// <summary>Position in the back buffering list</summary>
 		private int bufferingIndex = 0;
@@ -230,12 +230,12 @@ namespace Torvolio.PlugIns.Converter
 
 			// Sets up datapath
 			AddRootNode( ResourceHelper.GetString("strObjectPath"), RootNodes.ObjectCatalog,
-				CyUtil.IO.IOManager.IORegistry[CyUtil.IO.CyFileType.Scene].DefaultPaths.GetDefaultPath(),
+				Torvolio.PrilaZo.IO.IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Scene].DefaultPaths.GetDefaultPath(),
 				ShellIcons.DefaultShellIcons.ObjectPath);
 
 			// Sets up userdata
 			AddRootNode(ResourceHelper.GetString("strUserObjectPath"), RootNodes.UserObjects,
-                CyUtil.IO.IOManager.IORegistry[CyUtil.IO.CyFileType.Scene].DefaultPaths.UserPath,
+                Torvolio.PrilaZo.IO.IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Scene].DefaultPaths.UserPath,
                 ShellIcons.DefaultShellIcons.ObjectUserPath);
 
 			//Roottrees are finished

@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.Converter
 		private System.Windows.Forms.RadioButton optReplace;
 		private Infragistics.Win.Misc.UltraButton btnEditMaterial;
 		private Infragistics.Win.Misc.UltraGroupBox grpMaterial;
-		private FilePicker materialFilePicker;
+		private Torvolio.WelneRel.Controls.FilePicker materialFilePicker;
 		private Infragistics.Win.Misc.UltraButton btnNewMaterial;
 		private System.Windows.Forms.Label lblDesPath;
 		private PathLabel edtNewConvertDir;
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.Converter
 			this.grpMaterial = new Infragistics.Win.Misc.UltraGroupBox();
 			this.lblFile = new System.Windows.Forms.Label();
 			this.btnNewMaterial = new Infragistics.Win.Misc.UltraButton();
-			this.materialFilePicker = new Torvolio.CyGUI.Controls.FilePicker();
+			this.materialFilePicker = new Torvolio.WelneRel.Controls.FilePicker();
 			this.chkNormalMap = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
 			((System.ComponentModel.ISupportInitialize)(this.grpOptions)).BeginInit();
 			this.grpOptions.SuspendLayout();

@@ -2,14 +2,9 @@ using System;
 using System.Management;
 using System.Windows.Forms;
 
-using Torvolio.PlugIns.Converter.Resources;
 
-using CyCore;
-using CyGUI;
 
-using CyMath;
 
-using CyUtil;
 
 using Infragistics.Win;
 using Infragistics.Win.Misc;

@@ -9,8 +9,6 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.PrilaZo.CyWindows.Scripting;
-using Torvolio.CyCore.Project;
 using System.Collections;
 
 using Infragistics.Win.UltraWinEditors;

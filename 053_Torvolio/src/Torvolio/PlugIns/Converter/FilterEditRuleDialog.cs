@@ -1,7 +1,6 @@
 using System;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.CyWindows.Scripting;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Infragistics.Win.Misc;

@@ -21,7 +21,7 @@ namespace Torvolio.PlugIns.Converter
         private RadioButton optFolder;
         private CheckBox chkIncludeSubfolders;
         private FolderPicker folderPicker;
-        private FilePicker filePicker;
+        private Torvolio.WelneRel.Controls.FilePicker filePicker;
         private System.ComponentModel.IContainer components;
         private CheckBox chkOverwriteExistingChunks;
         private readonly ReplacementHandler replacementHandler;
@@ -202,7 +202,7 @@ namespace Torvolio.PlugIns.Converter
             this.optFolder = new System.Windows.Forms.RadioButton();
             this.chkIncludeSubfolders = new System.Windows.Forms.CheckBox();
             this.folderPicker = new Torvolio.CyGUI.Controls.FolderPicker();
-            this.filePicker = new Torvolio.CyGUI.Controls.FilePicker();
+            this.filePicker = new Torvolio.WelneRel.Controls.FilePicker();
             this.chkOverwriteExistingChunks = new System.Windows.Forms.CheckBox();
             this.SuspendLayout();
             // 

@@ -5,7 +5,7 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.ViewMan2D;
+using static Torvolio.CyCore.ViewMan2D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;

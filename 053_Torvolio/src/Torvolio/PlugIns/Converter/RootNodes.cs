@@ -1,8 +1,6 @@
 using System;
 using System.Drawing.Design;
 using System.Windows.Forms;
-using Torvolio.PlugIns.Converter.Resources;
-using CyUtil;
 
 namespace Torvolio.PlugIns.Converter
 {

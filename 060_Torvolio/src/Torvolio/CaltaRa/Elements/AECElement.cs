@@ -36,7 +36,7 @@ namespace Torvolio.CaltaRa.Elements
   /// </summary>
   [Serializable]
   [ClassVersion(2)]
-  public abstract class AECElement : BConstructionalElement, IAECElement, IItemTextProvider, IViewMapButtonProvider, IShowMeasureLinesProvider, IAutoPositionTextProvider
+  public abstract class AECElement : BConstructionalElement, IAECElement, IItemTextProvider, IViewMapButtonProvider, IShowMeasureLinesProvider, IAutoPositionTextProvider, IMutatorTarget
   {
     /// <summary>
     /// This is the smallest end overshoot, 0.01, for which DrawMeasureLine still draws a dimension.
@@ -1252,6 +1252,7 @@ namespace Torvolio.CaltaRa.Elements
     {
       // Clipping stays off during the edit until FinalizeUpdate turns it back on.
       AECManager.DisableClipping();
+      this.dataApplied = false;
 
       if (this.IsTreeElement || this.IsPartOfTree)
         this.InitDelegates(TreeMutationReason.Changed);
@@ -1280,6 +1281,25 @@ namespace Torvolio.CaltaRa.Elements
       }
 
       base.InitializeUpdateUndo();
+    }
+
+    // Set by ApplyDataToObject: the data came from the dialog's OK/Apply (or from code), not only
+    // from a preview change.
+    [NonSerialized]
+    private bool dataApplied;
+
+    /// <summary>
+    /// Whether data was applied to the element since InitializeUpdate (not only changed in preview).
+    /// </summary>
+    protected bool DataApplied
+    {
+      get { return this.dataApplied; }
+    }
+
+    public override bool ApplyDataToObject(System.Collections.IList modifiedDataObjects, CyDialogChangeEventArgs eventArgs)
+    {
+      this.dataApplied = eventArgs == null || eventArgs.Reason == DialogChangeReason.ApplyData || eventArgs.Reason == DialogChangeReason.FinishingDialog;
+      return base.ApplyDataToObject(modifiedDataObjects, eventArgs);
     }
 
     /// <summary>
@@ -2971,6 +2991,91 @@ namespace Torvolio.CaltaRa.Elements
       public virtual bool PositionTextVisible { get => false; }
 
       public override bool AllowDrawCustom => true;
+
+    #region IMutatorTarget
+    // The mutators (solid subtractions) cutting the element; set again by Mutation on every update,
+    // so they are not saved.
+    [NonSerialized]
+    private List<IMutatorObject> mutatorReferences;
+    [NonSerialized]
+    private bool hasBeenMutated;
+
+    /// <summary>The mutators referenced by the element (null while there is none).</summary>
+    public IList<IMutatorObject> MutatorReferences
+    {
+      get { return this.mutatorReferences; }
+    }
+
+    public virtual void AddMutatorReference(IMutatorObject mutatorObject)
+    {
+      if (mutatorObject == null)
+        return;
+      if (this.mutatorReferences == null)
+        this.mutatorReferences = new List<IMutatorObject>();
+      if (!this.mutatorReferences.Contains(mutatorObject))
+        this.mutatorReferences.Add(mutatorObject);
+    }
+
+    public virtual void RemoveMutatorReference(IMutatorObject mutatorObject)
+    {
+      if (this.mutatorReferences == null)
+        return;
+      this.mutatorReferences.Remove(mutatorObject);
+      if (this.mutatorReferences.Count == 0)
+        this.mutatorReferences = null;
+    }
+
+    /// <summary>Whether the element's geometry was cut by its mutators (DoMutation made a cut).</summary>
+    public bool HasBeenMutated
+    {
+      get { return this.hasBeenMutated; }
+      set { this.hasBeenMutated = value; }
+    }
+
+    /// <summary>
+    /// Builds the element's solids anew, uncut, and drops its scene node, so that DoMutation cuts the
+    /// fresh geometry.
+    /// </summary>
+    public virtual void RebuildForMutation()
+    {
+      this.ConstructSolidGeometry();
+      this.DisposeVisualizationObject(false);
+      this.hasBeenMutated = false;
+    }
+
+    /// <summary>Whether a referenced mutator's bounds cut into the element's bounds.</summary>
+    public override bool IsIntersectedByMutator()
+    {
+      return this.CheckMutatorBounds(BoundsIntersectionType.Intersection);
+    }
+
+    /// <summary>Whether a referenced mutator's bounds enclose the element completely.</summary>
+    public override bool IsInvisibleByMutator()
+    {
+      return this.CheckMutatorBounds(BoundsIntersectionType.Enclosure);
+    }
+
+    private bool CheckMutatorBounds(BoundsIntersectionType intersectionType)
+    {
+      if (this.mutatorReferences == null)
+        return false;
+      IBounds bounds = this.GetBounds();
+      if (bounds == null || bounds.Empty)
+        return false;
+      foreach (IMutatorObject mutator in this.mutatorReferences)
+      {
+        if (mutator.CheckBounds(bounds) == intersectionType)
+        {
+          // DoMutation asks this before it cuts: an element found cut is marked as mutated, so a
+          // later change of the mutator rebuilds it (AECManager.FinalizeUpdate).
+          if (intersectionType == BoundsIntersectionType.Intersection)
+            this.hasBeenMutated = true;
+          return true;
+        }
+      }
+      return false;
+    }
+    #endregion IMutatorTarget
     }
   #endregion AECElement
 }

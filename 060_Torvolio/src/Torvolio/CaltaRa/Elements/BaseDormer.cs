@@ -1054,17 +1054,17 @@ namespace Torvolio.CaltaRa.Elements
 			switch (wallLocation)
 			{
 				case WallLocation.Front:
-					wallEdge = DormerProperties.RoofSection.CreateWallEdgeFront(backPlane);
+					wallEdge = DormerProperties.DormerShape.CreateWallEdgeFront(backPlane);
 					if (wallEdge != null)
 						AddSingleWalls(foil, wallEdge, DormerProperties.SecFront, wallLocation, insert);
 					break;
 				case WallLocation.Left:
-					wallEdge = DormerProperties.RoofSection.CreateWallEdgeLeft(backPlane);
+					wallEdge = DormerProperties.DormerShape.CreateWallEdgeLeft(backPlane);
 					if (wallEdge != null)
 						AddSingleWalls(foil, wallEdge, DormerProperties.SecLeft, wallLocation, insert);
 					break;
 				case WallLocation.Right:
-					wallEdge = DormerProperties.RoofSection.CreateWallEdgeRight(backPlane);
+					wallEdge = DormerProperties.DormerShape.CreateWallEdgeRight(backPlane);
 					if (wallEdge != null)
 						AddSingleWalls(foil, wallEdge, DormerProperties.SecRight, wallLocation, insert);
 					break;
@@ -1247,11 +1247,11 @@ namespace Torvolio.CaltaRa.Elements
 					// The three wall sections use edges built from the back plane; any other
 					// section uses its own reference edge.
 					if (DormerProperties.SecLeft.Equals(sec))
-						reference = DormerProperties.RoofSection.CreateWallEdgeLeft(backPlane);
+						reference = DormerProperties.DormerShape.CreateWallEdgeLeft(backPlane);
 					else if (DormerProperties.SecRight.Equals(sec))
-						reference = DormerProperties.RoofSection.CreateWallEdgeRight(backPlane);
+						reference = DormerProperties.DormerShape.CreateWallEdgeRight(backPlane);
 					else if (DormerProperties.SecFront.Equals(sec))
-						reference = DormerProperties.RoofSection.CreateWallEdgeFront(backPlane);
+						reference = DormerProperties.DormerShape.CreateWallEdgeFront(backPlane);
 					else
 						reference = sec.ReferenceEdge;
 
@@ -1326,10 +1326,10 @@ namespace Torvolio.CaltaRa.Elements
 			// Without a back plane the side walls fall back to their sections' reference edges.
 			if (backPlane != null)
 			{
-				Line3 left = props.RoofSection.CreateWallEdgeLeft(backPlane);
+				Line3 left = props.DormerShape.CreateWallEdgeLeft(backPlane);
 				if (left != null)
 					lineList.Add(new Line2(left));
-				Line3 right = props.RoofSection.CreateWallEdgeRight(backPlane);
+				Line3 right = props.DormerShape.CreateWallEdgeRight(backPlane);
 				if (right != null)
 					lineList.Add(new Line2(right));
 			}
@@ -1444,7 +1444,7 @@ namespace Torvolio.CaltaRa.Elements
 			try
 			{
 				DormerBaseProperties props = DormerProperties;
-				props.RoofSection.CopyValuesToCyRoof(parentSection, destination, dormerIndex);
+				props.DormerShape.CopyValuesToCyRoof(parentSection, destination, dormerIndex);
 
 				// last for correct dormer separation
 				if (props.EavesBreak)

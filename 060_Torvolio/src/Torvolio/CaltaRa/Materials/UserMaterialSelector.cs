@@ -1,4 +1,5 @@
 using System.ComponentModel;
+using Torvolio.CaltaRa.Collections;
 
 namespace Torvolio.CaltaRa.Materials
 {
