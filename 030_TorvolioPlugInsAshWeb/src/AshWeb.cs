@@ -51,7 +51,7 @@ namespace Torvolio.PlugIns.AshWeb
 
 				VersionResources.ReadOpen();
 				plugInHost.PlugInMenubarAddMenu(plugInSubMenu, ResourceHelper.GetString("strPlugInMenu"),
-					VersionResources.ReadValue<Bitmap>("img3DTorvolio"));
+					VersionResources.ReadValue<Bitmap>("img3DTorvolio", null));
 			}
 			catch (Exception error)
 			{
@@ -78,8 +78,8 @@ namespace Torvolio.PlugIns.AshWeb
 
 			var plugInMenuEntryCategory = new PlugInMenuEntry(this,
 				ResourceHelper.GetString("strTrainingVideos"),
-				MenuCategories.Help | MenuCategories.PlugIns,
-				SubMenuCategories.PlugIns | SubMenuCategories.TeachingMaterial,
+				MenuCategories.Help,
+				SubMenuCategories.HelpPlugIn,
 				OnMenuEntryTrainingVideosClick) { EntryIndex = 5, Activate = MenuEntryActivation.None };
 			plugInMenuEntryCategory.ImageIndex = plugInHost.MenuAddImage(ResourceHelper.LoadBitmap("imgVideo"));
 			plugInHost.MenuAddEntry(plugInMenuEntryCategory);
@@ -91,19 +91,19 @@ namespace Torvolio.PlugIns.AshWeb
 
 			// The count is queried again on every pass, so the service is asked for it once per
 			// item plus once more.
-			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.Custom); i++)
+			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.Settings); i++)
 			{
-				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.Custom, i);
+				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.Settings, i);
 				// A None ID marks a slot with no action, and it is skipped without creating an
 				// entry.
-				if (menuId == AshInet2Api64.AinetMenuID.None)
+				if (menuId == AshInet2Api64.AinetMenuID.Seperator)
 					continue;
 
-				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.Custom, i);
+				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.Settings, i);
 
 				var plugInMenuEntry = new PlugInMenuEntry(this, Marshal.PtrToStringUni(menuText),
-					MenuCategories.Navigate,
-					SubMenuCategories.All,
+					MenuCategories.Information,
+					SubMenuCategories.InfoWebLinks,
 					OnMenuEntryMenuWeb);
 				// The text is copied into a managed string first, and only then is the native
 				// buffer released.
@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.AshWeb
 
 				_plugInMenuItem.Add(plugInMenuEntry.Key, menuId);
 
-				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.Custom, i);
+				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.Settings, i);
 				if (menuIcon != IntPtr.Zero)
 				{
 					// The icon is converted to a Bitmap before DestroyIcon, because the Icon from
@@ -125,12 +125,12 @@ namespace Torvolio.PlugIns.AshWeb
 			}
 
 			var firstInGroup = true;
-			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.DeferredCustom); i++)
+			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.MyPelmerel); i++)
 			{
-				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.DeferredCustom, i);
+				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.MyPelmerel, i);
 				// In the deferred list, None acts as a separator, so the next real item starts a
 				// new group.
-				if (menuId == AshInet2Api64.AinetMenuID.None)
+				if (menuId == AshInet2Api64.AinetMenuID.Seperator)
 				{
 					firstInGroup = true;
 					continue;
@@ -147,12 +147,12 @@ namespace Torvolio.PlugIns.AshWeb
 					FirstInGroup = firstInGroup
 				};
 
-				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.DeferredCustom, i);
+				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.MyPelmerel, i);
 
 				deferredMenuItemEntry.Text = Marshal.PtrToStringUni(menuText);
 				AshInet2Api64.ainet_FreeWideString(menuText);
 
-				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.DeferredCustom, i);
+				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.MyPelmerel, i);
 				if (menuIcon != IntPtr.Zero)
 				{
 					var bitmap = Icon.FromHandle(menuIcon);
@@ -171,24 +171,24 @@ namespace Torvolio.PlugIns.AshWeb
 				firstInGroup = false;
 			}
 
-			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.ReportsAndLinks); i++)
+			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.Help); i++)
 			{
-				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.ReportsAndLinks, i);
-				if (menuId == AshInet2Api64.AinetMenuID.None)
+				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.Help, i);
+				if (menuId == AshInet2Api64.AinetMenuID.Seperator)
 					continue;
 
-				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.ReportsAndLinks, i);
+				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.Help, i);
 
 				var plugInEntry = new PlugInMenuEntry(this, Marshal.PtrToStringUni(menuText),
-					MenuCategories.Help | MenuCategories.PlugIns,
-					SubMenuCategories.PlugIns | SubMenuCategories.TeachingMaterial,
+					MenuCategories.Help,
+					SubMenuCategories.HelpPlugIn,
 					OnMenuEntryMenuWeb);
 
 				AshInet2Api64.ainet_FreeWideString(menuText);
 
 				_plugInMenuItem.Add(plugInEntry.Key, menuId);
 
-				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.ReportsAndLinks, i);
+				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.Help, i);
 				if (menuIcon != IntPtr.Zero)
 				{
 					var bitmap = Icon.FromHandle(menuIcon);
@@ -235,7 +235,7 @@ namespace Torvolio.PlugIns.AshWeb
 			// items.
 			if (_deferredMenuItem.ContainsKey(guid) &&
 			    AshInet2Api64.ainet_ProcessMenuItem(Torvolio.CyCore.Application.MDIForm.Handle, (int)_deferredMenuItem[guid]) ==
-			    AshInet2Api64.AinetResult.Succeess)
+			    AshInet2Api64.AinetResult.Ok)
 				Torvolio.CyCore.Application.MDIForm.Close();
 		}
 

@@ -3,15 +3,14 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.IO;
 
-using Brivelin;
-using Brivelin.CyPlugIn;
-using Brivelin.CyCore;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Collections;
-using Brivelin.CyVisu.Public;
-using Brivelin.PrilaZo.IO;
+using Torvolio.CyPlugIn;
+using Torvolio.CyCore;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.PrilaZo.IO;
 
 namespace Brivelin.Plugins.Export3D
 {
@@ -85,14 +84,14 @@ namespace Brivelin.Plugins.Export3D
                     if (!(writer is IExportMenuEntryProvider))
                     {
                         //these applications only offer the native object format
-                        if (Brivelin.CyCore.Application.AppGuid.Equals(new Guid("{5EBC77FE-B742-4761-8360-CC62FFA8B3A4}")) ||
-                            Brivelin.CyCore.Application.AppGuid.Equals(new Guid("{F7904D86-3DE8-490d-B177-C4D2900C210B}")) ||
-                            Brivelin.CyCore.Application.AppGuid.Equals(new Guid("{04BE5A2B-16D2-489d-A514-F3A2D7924A82}")))
+                        if (Torvolio.CyCore.Application.AppGuid.Equals(new Guid("{5EBC77FE-B742-4761-8360-CC62FFA8B3A4}")) ||
+                            Torvolio.CyCore.Application.AppGuid.Equals(new Guid("{F7904D86-3DE8-490d-B177-C4D2900C210B}")) ||
+                            Torvolio.CyCore.Application.AppGuid.Equals(new Guid("{04BE5A2B-16D2-489d-A514-F3A2D7924A82}")))
                         {
                             // In the three listed applications, every writer except
                             // CYGObjectWriter is dropped, so those applications show only that
                             // writer's formats.
-                            if (!(writer is Brivelin.CyVisu.Files.CYGObjectWriter))
+                            if (!(writer is Torvolio.CyVisu.Files.CYGObjectWriter))
                                 continue;
                         }
                         // A writer with several supported file types gets one menu entry per type,
@@ -234,7 +233,7 @@ namespace Brivelin.Plugins.Export3D
             FileTypeDescription desc = sender.Description;
             // The file dialog is set up with this entry's writer and file type, so the chosen path
             // matches the format of the clicked entry.
-            CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Model3D, writer, desc);
+            CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Mesh, writer, desc);
             if (dlg.ShowDialog() != DialogResult.OK)
                 return;
             Export3DOptions exportDlg = new Export3DOptions();

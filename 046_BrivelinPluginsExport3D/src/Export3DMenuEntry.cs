@@ -1,13 +1,13 @@
 using System;
 using System.Runtime.CompilerServices;
 
-using Brivelin.CyPlugIn;
-using Brivelin.CyCore;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyVisu.Collections;
-using Brivelin.PrilaZo.IO;
+using Torvolio.CyPlugIn;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyVisu.Collections;
+using Torvolio.PrilaZo.IO;
 
 namespace Brivelin.Plugins.Export3D
 {
@@ -42,11 +42,11 @@ namespace Brivelin.Plugins.Export3D
             _writer = writer;
             _description = desc; 
 
-            // The menu text is the file type description, and the entry is placed in the standard
-            // file export submenu. Registration happens inside the constructor, so creating an
+            // The menu text is the file type description, and the entry is placed in the 3D output
+            // submenu of the output menu. Registration happens inside the constructor, so creating an
             // entry always adds a menu item.
-            PlugInMenuEntry menuEntry = new PlugInMenuEntry(plugIn, desc.Description, MenuCategories.FileExport,
-                SubMenuCategories.FileExportStandard, new MenuEntryEventHandler(OnMenuEntryClick));
+            PlugInMenuEntry menuEntry = new PlugInMenuEntry(plugIn, desc.Description, MenuCategories.Output,
+                SubMenuCategories.Output3DOutput, new MenuEntryEventHandler(OnMenuEntryClick));
             plugInHost.MenuAddEntry(menuEntry);
         }
 
@@ -54,7 +54,7 @@ namespace Brivelin.Plugins.Export3D
         /// internal method to raise the MenuEntryClick event.
         /// </summary>
         /// <param name="view">the IView to pass to the menu entry event</param>
-        private void OnMenuEntryClick(IView view)
+        private void OnMenuEntryClick(IView view, string key)
         {
             // With no subscriber, a click does nothing.
             if (_OnMenuEntryClick != null)

@@ -124,6 +124,25 @@ namespace Torvolio.CyCore
 
 		#region methods
 
+		/// <summary>
+		/// Makes the foil the active foil (the one new objects go into) of every view of its
+		/// document.
+		/// </summary>
+		public void SetActive()
+		{
+			if (this.Document == null)
+			{
+				return;
+			}
+			foreach (IView view in this.Document.Views)
+			{
+				if (view != null && view.ViewMap != null)
+				{
+					view.ViewMap.ActiveFoil = this;
+				}
+			}
+		}
+
 		public override void AddBaseObject(BaseObject baseObject)
 		{
 			base.AddBaseObject(baseObject);

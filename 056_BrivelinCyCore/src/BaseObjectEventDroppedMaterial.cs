@@ -44,6 +44,12 @@ namespace Torvolio.CyCore
 		/// </summary>
 		public bool materialDropped;
 
+		/// <summary>
+		/// True when the texture transform is to be fitted to the texture's physical size (the drop
+		/// brings no texture transform of its own).
+		/// </summary>
+		public bool applyTextureDimensions;
+
 		// constructor, sets data members
 		public BaseObjectEventDroppedMaterial(Vector3 dropPoint, IMaterial oldMaterial, IMaterial newMaterial, ITexture oldTexture, ITexture newTexture,
 			Transform3D oldTextureTransform, Transform3D newTextureTransform, bool materialDropped)
@@ -57,6 +63,7 @@ namespace Torvolio.CyCore
 			this.oldTextureTransform = oldTextureTransform;
 			this.newTextureTransform = newTextureTransform;
 			this.materialDropped = materialDropped;
+			this.applyTextureDimensions = newTextureTransform == null;
 		}
 	}
 }

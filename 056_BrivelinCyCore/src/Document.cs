@@ -80,6 +80,14 @@ namespace Torvolio.CyCore
 			this.docToolStack = new ToolStack(this);
 			this.docGroup = new BGroup(this);
 			this.viewManContainer = (ViewManCollList)info.GetValue("ViewManContainer", typeof(ViewManCollList));
+			// Documents saved before view categories existed have none.
+			foreach (SerializationEntry entry in info)
+				{
+				if (entry.Name == "ViewCategories" && entry.Value != null)
+					{
+					this.viewCategories = (List<ViewCategories.ViewCategory>)entry.Value;
+					}
+				}
 			this.viewManContainer.IsUnique = true;
 			this.viewMansEnabled = true;
 			this.docUndoManager = new UndoManager(this);
@@ -134,6 +142,7 @@ namespace Torvolio.CyCore
 			base.GetObjectData(info, context);
 			info.AddValue("DocumentGUID", this.docID);
 			info.AddValue("ViewManContainer", this.viewManContainer);
+			info.AddValue("ViewCategories", this.viewCategories);
 			}
 
 		/// <summary>
@@ -237,6 +246,77 @@ namespace Torvolio.CyCore
 			get
 				{
 				return this.docViewList;
+				}
+			}
+
+		private List<ViewCategories.ViewCategory> viewCategories = new List<ViewCategories.ViewCategory>();
+
+		/// <summary>
+		/// The named groups the document viewer sorts the document's views into; saved with the
+		/// document.
+		/// </summary>
+		public List<ViewCategories.ViewCategory> ViewCategories
+			{
+			get
+				{
+				return this.viewCategories;
+				}
+			}
+
+		/// <summary>
+		/// Raised when the user asks to copy the active foil to another foil (the document viewer
+		/// runs the copy); see <see cref="RequestCopyToFoil"/>.
+		/// </summary>
+		[field: NonSerialized]
+		public event EventHandler CopyToFoil;
+
+		public void RequestCopyToFoil()
+			{
+			EventHandler handler = this.CopyToFoil;
+			if (handler != null)
+				{
+				handler(this, EventArgs.Empty);
+				}
+			}
+
+		/// <summary>
+		/// Moves the objects into another foil of the document: each is taken out of its foil and
+		/// put into the destination foil (sendEvents: the remove and insert events are raised).
+		/// The undo manager has no entry kind that restores an object's foil, so no undo entry is
+		/// made.
+		/// </summary>
+		public void ChangeObjectFoil(BaseObjectCollList objects, BFoil destinationFoil, bool sendEvents)
+			{
+			if (objects == null || destinationFoil == null)
+				{
+				return;
+				}
+
+			BaseObject[] moving = new BaseObject[objects.Count];
+			for (int i = 0; i < objects.Count; i++)
+				{
+				moving[i] = objects[i] as BaseObject;
+				}
+
+			bool viewMansAreDisabled = this.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+			try
+				{
+				foreach (BaseObject baseObject in moving)
+					{
+					if (baseObject == null || baseObject.Foil == destinationFoil)
+						{
+						continue;
+						}
+					this.Remove(baseObject, UndoMode.None, false, sendEvents);
+					this.Insert(baseObject, destinationFoil, UndoMode.None, false, sendEvents);
+					}
+				}
+			finally
+				{
+				if (viewMansAreDisabled)
+					{
+					this.EnableAllViewMans(true);
+					}
 				}
 			}
 

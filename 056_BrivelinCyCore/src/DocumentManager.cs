@@ -117,6 +117,11 @@ namespace Torvolio.CyCore
       /// </summary>
       public event FoilEventHandler ActiveFoilChanged;
 
+      /// <summary>
+      /// Is raised after the active foil of a view changed.
+      /// </summary>
+      public event ViewEventHandler ActiveViewFoilChanged;
+
       // HANDLE EVENTS ==========================================================
 
       /// <summary>
@@ -305,6 +310,24 @@ namespace Torvolio.CyCore
       {
          if (ActiveFoilChanged != null)
             ActiveFoilChanged(args);
+      }
+
+      /// <summary>
+      /// Raise <see cref="ActiveViewFoilChanged"/> event.
+      /// </summary>
+      internal void OnActiveViewFoilChanged(ViewEventArgs args)
+      {
+         if (ActiveViewFoilChanged != null)
+            ActiveViewFoilChanged(args);
+      }
+
+      /// <summary>
+      /// Raise <see cref="ViewVisibilityChanged"/> event for a view shown or hidden outside the
+      /// document manager (the document viewer hides views).
+      /// </summary>
+      public void FireViewVisibilityChanged(ViewEventArgs args)
+      {
+         OnViewVisibilityChanged(args);
       }
 
       #endregion 

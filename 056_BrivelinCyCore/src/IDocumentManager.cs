@@ -43,6 +43,11 @@ namespace Torvolio.CyCore
 
 		event FoilEventHandler ActiveFoilChanged;
 
+		/// <summary>
+		/// Raised after a view's active foil changed; the arguments name the view.
+		/// </summary>
+		event ViewEventHandler ActiveViewFoilChanged;
+
 		void NewDocument();
 
 		void NewDocument(bool callProjectStartCategorie, ProjectStartCategorie startCatPara);

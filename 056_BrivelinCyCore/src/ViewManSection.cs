@@ -21,7 +21,7 @@ namespace Torvolio.CyCore
 	/// <see cref="ClipDefaultFillProps"/>, the edges behind the plane are drawn with the object's line.
 	/// </summary>
 	[Serializable]
-	public class ViewManSection : ViewMan2D
+	public class ViewManSection : ViewMan2D, IHideableView
 	{
 		private const double Epsilon = 1e-9;
 
@@ -213,6 +213,18 @@ namespace Torvolio.CyCore
 		{
 			get { return this.isHidden; }
 			set { this.isHidden = value; }
+		}
+
+		/// <summary>
+		/// Set before a close that must close the section's view and not only hide it.
+		/// </summary>
+		[NonSerialized]
+		private bool hardCloseView;
+
+		public bool HardCloseView
+		{
+			get { return this.hardCloseView; }
+			set { this.hardCloseView = value; }
 		}
 
 		/// <summary>

@@ -1020,9 +1020,25 @@ namespace Torvolio.CyCore
                     }
                 }
 
+                bool changed = activeFoil == null || !activeFoil.Equals(value);
                 activeFoil = value;
+                // The views' listeners read the new foil from the view, so they hear of it last.
+                if (changed && docman != null)
+                {
+                    docman.OnActiveViewFoilChanged(new ViewEventArgs(this.view));
+                }
             }
-        }         
+        }
+
+        /// <summary>
+        /// True when the view draws on its own foil only: no other foil can be made current in it.
+        /// </summary>
+        public bool StaticFoil { get; set; }
+
+        /// <summary>
+        /// Raised after the user changed which foils the view shows (the visibility dialog).
+        /// </summary>
+        public event EventHandler VisibleFoilsChanged;         
 
         #endregion
 
@@ -1749,6 +1765,7 @@ namespace Torvolio.CyCore
                         // FinalizeUpdate receives that decision.
                         bool recalcAll = dlg.InitializeUpdate();
                         dlg.FinalizeUpdate(recalcAll);
+                        VisibleFoilsChanged?.Invoke(this, EventArgs.Empty);
                     }
                 }
                 catch
@@ -1763,6 +1780,10 @@ namespace Torvolio.CyCore
             else
             {
                 DialogResult res = dlg.ShowDialog(Application.MDIWindow);
+                if (res == DialogResult.OK)
+                {
+                    VisibleFoilsChanged?.Invoke(this, EventArgs.Empty);
+                }
             }
         }
 

@@ -3,15 +3,15 @@ using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.Licensing;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyPlugIn;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Win32;
-using Brivelin.CyGUI;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Licensing;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyPlugIn;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Win32;
+using Torvolio.CyGUI;
 
 namespace Brivelin.PlugIns.PdfConverter
 {
@@ -60,7 +60,7 @@ namespace Brivelin.PlugIns.PdfConverter
     public void Initialize(IPlugInHost plugInHost)
     {
       // init license check
-      SevLockApi.InitializeAccess(c_appId, c_trialPeriod);
+      SevLockHelper.InitializeAccess(c_appId, c_trialPeriod);
       // A non-zero result means expired; throwing here stops the plug-in from registering any menu
       // entries.
       if (SevLockApi.HasExpired() != 0)
@@ -74,14 +74,14 @@ namespace Brivelin.PlugIns.PdfConverter
       PdfConverter.ArconosDir = Path.Combine(GlobalConfig.AppPlugInPath, "arconos");
 
       // add menu entry
-      PlugInMenuEntry mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), MenuCategories.FileImport, SubMenuCategories.FileImport_Plans, new MenuEntryEventHandler(OnImportMenuEntryClick));
+      PlugInMenuEntry mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), MenuCategories.File, SubMenuCategories.FileImport, new MenuEntryEventHandler(OnImportMenuEntryClick));
       plugInHost.MenuAddEntry(mnuEntry);
 
       myHelpFile = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
       // The help entry is added only when the host finds the help file.
       if (myHelpFile != null)
       {
-        mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.Help_Plugins, new MenuEntryEventHandler(OnHelpMenuEntryClick));
+        mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.HelpPlugIn, new MenuEntryEventHandler(OnHelpMenuEntryClick));
         plugInHost.MenuAddEntry(mnuEntry);
       }
     }
@@ -123,8 +123,8 @@ namespace Brivelin.PlugIns.PdfConverter
       {
         // Access is initialized before each query because the licence properties may be read
         // before Initialize runs.
-        SevLockApi.InitializeAccess(c_appId, c_trialPeriod);
-        return SevLockApi.IsRegisteredWithSerial();
+        SevLockHelper.InitializeAccess(c_appId, c_trialPeriod);
+        return SevLockApi.IsRegistered() != 0;
       }
     }
 
@@ -132,7 +132,7 @@ namespace Brivelin.PlugIns.PdfConverter
     {
       get
       {
-        SevLockApi.InitializeAccess(c_appId, c_trialPeriod);
+        SevLockHelper.InitializeAccess(c_appId, c_trialPeriod);
         // Can go negative once more days have been used than the trial allows.
         return c_trialPeriod - SevLockApi.DaysUsed();
       }
@@ -142,7 +142,7 @@ namespace Brivelin.PlugIns.PdfConverter
     {
       get
       {
-        SevLockApi.InitializeAccess(c_appId, c_trialPeriod);
+        SevLockHelper.InitializeAccess(c_appId, c_trialPeriod);
         return SevLockApi.HasExpired() != 0;
       }
     }
@@ -154,14 +154,14 @@ namespace Brivelin.PlugIns.PdfConverter
         // Returned without touching the licence API when the key file does not exist.
         return 9;
       }
-      SevLockApi.InitializeAccess(c_appId, c_trialPeriod);
+      SevLockHelper.InitializeAccess(c_appId, c_trialPeriod);
       return SevLockApi.ReadKeyFile(path, 0);
     }
     #endregion
 
     #region Event handling
 
-    private void OnImportMenuEntryClick(IView view)
+    private void OnImportMenuEntryClick(IView view, string key)
     {
       ViewMap2D v2d = view.ViewMap as ViewMap2D;
       if (v2d == null)
@@ -173,9 +173,9 @@ namespace Brivelin.PlugIns.PdfConverter
       // get import file path
       UpdateDxfImportInfo();
       PdfLoader pdfLoader = new PdfLoader();
-      CyOpenFileDialog fd = new CyOpenFileDialog(CyFileType.Import, pdfLoader);
+      CyOpenFileDialog fd = new CyOpenFileDialog(CyFileType.Graphics2D, pdfLoader);
 
-      if (fd.ShowDialog(Brivelin.CyCore.Application.MDIWindow) != DialogResult.OK)
+      if (fd.ShowDialog(Torvolio.CyCore.Application.MDIWindow) != DialogResult.OK)
       {
         return;
       }
@@ -190,7 +190,7 @@ namespace Brivelin.PlugIns.PdfConverter
 
       // call import message dialog
       PdfImportDialog dlg = new PdfImportDialog();
-      dlg.ShowDialog(Brivelin.CyCore.Application.MDIWindow, pdfLoader.ImportData);
+      dlg.ShowDialog(Torvolio.CyCore.Application.MDIWindow, pdfLoader.ImportData);
       if (!string.IsNullOrEmpty(pdfLoader.ImportData.DxfImportFile))
       {
         try
@@ -219,9 +219,9 @@ namespace Brivelin.PlugIns.PdfConverter
       }
     }
 
-    private void OnHelpMenuEntryClick(IView view)
+    private void OnHelpMenuEntryClick(IView view, string key)
     {
-      Help.ShowHelp(Brivelin.CyCore.Application.MDIForm, this.myHelpFile, HelpNavigator.TableOfContents);
+      Help.ShowHelp(Torvolio.CyCore.Application.MDIForm, this.myHelpFile, HelpNavigator.TableOfContents);
     }
 
 
@@ -237,7 +237,7 @@ namespace Brivelin.PlugIns.PdfConverter
       }
       try
       {
-        foreach (Brivelin.CyCore.PlugIn.PlugInData pdata in Brivelin.CyCore.PlugIn.CyPlugInHost.PlugIns)
+        foreach (Torvolio.CyCore.PlugIn.PlugInData pdata in Torvolio.CyCore.PlugIn.CyPlugInHost.PlugIns)
         {
           if (pdata.AssemblyFullName.Contains("DxfImport"))
           {

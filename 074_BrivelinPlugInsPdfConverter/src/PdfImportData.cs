@@ -1,8 +1,8 @@
 using System;
 using System.Collections.Specialized;
 using System.Runtime.Serialization;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.PdfConverter
 {

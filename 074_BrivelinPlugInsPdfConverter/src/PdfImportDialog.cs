@@ -3,14 +3,13 @@ using System.Windows.Forms;
 using System.Resources;
 using System.ComponentModel;
 
-using Brivelin.CyCore;
-using Brivelin.PrilaZo;
-using Brivelin.CyCore.Managers;
-using Brivelin.PrilaZo.IO;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore.Update;
+using Torvolio.CyCore;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore.Update;
 
 
 namespace Brivelin.PlugIns.PdfConverter
@@ -34,7 +33,7 @@ namespace Brivelin.PlugIns.PdfConverter
 
     #region Construction
     
-    public PdfImportDialog() : base(DialogCreateFlags.SizeableWithSizeGrip)
+    public PdfImportDialog() : base(DialogCreateFlags.SizableArrow)
     {
       InitializeComponent();
     }
@@ -93,13 +92,13 @@ namespace Brivelin.PlugIns.PdfConverter
     {
       if (updatingDialogData)
       {
-        return UpdateDialogDataResult.UpdateNotNeeded;
+        return UpdateDialogDataResult.NoOperation;
       }
 
       PdfImportData importInfo = this.Data as PdfImportData;
       if (importInfo == null)
       {
-        return UpdateDialogDataResult.NoChange;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
       updatingDialogData = true;
 
@@ -107,11 +106,11 @@ namespace Brivelin.PlugIns.PdfConverter
 
       if (updateDialogData)
       {
-        rslt = UpdateDialogDataResult.Updated;
+        rslt = UpdateDialogDataResult.DataValidated;
       }
       else
       {
-        rslt = UpdateDialogDataResult.UpdateCanceled;
+        rslt = UpdateDialogDataResult.DialogUpdated;
       }
 
       updatingDialogData = false;
@@ -155,7 +154,7 @@ namespace Brivelin.PlugIns.PdfConverter
       IWriter export = IOManager.IORegistry[CyFileType.Graphics2D].FindWriterByExtension("x.dxf");
       CySaveFileDialog fd = new CySaveFileDialog(CyFileType.Graphics2D, export);
 
-      if (fd.ShowDialog(Brivelin.CyCore.Application.MDIWindow) != DialogResult.OK)
+      if (fd.ShowDialog(Torvolio.CyCore.Application.MDIWindow) != DialogResult.OK)
       {
         return;
       }

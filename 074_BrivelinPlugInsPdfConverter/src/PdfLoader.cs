@@ -2,9 +2,9 @@ using System;
 using System.IO;
 using System.Diagnostics;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Windows.Forms;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Windows.Forms;
 
 namespace Brivelin.PlugIns.PdfConverter
 {

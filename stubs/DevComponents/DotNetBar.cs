@@ -84,7 +84,21 @@ namespace DevComponents.DotNetBar
 
         public SideBar()
         {
-            panels.Changed += (s, e) => Rebuild();
+            panels.Changed += (s, e) =>
+            {
+                // The items of a panel are often added after the panel itself.
+                foreach (BaseItem panel in panels)
+                {
+                    panel.SubItems.Changed -= OnPanelItemsChanged;
+                    panel.SubItems.Changed += OnPanelItemsChanged;
+                }
+                Rebuild();
+            };
+        }
+
+        private void OnPanelItemsChanged(object sender, EventArgs e)
+        {
+            Rebuild();
         }
 
         public SubItemsCollection Panels { get { return panels; } }

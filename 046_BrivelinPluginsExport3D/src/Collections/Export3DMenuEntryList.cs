@@ -2,7 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
 namespace Brivelin.Plugins.Export3D.Collections
 {

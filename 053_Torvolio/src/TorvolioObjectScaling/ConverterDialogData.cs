@@ -1,3 +1,4 @@
+using ResourceHelper = Torvolio.PlugIns.Converter.ResourceHelper;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyGUI.Base;

@@ -1,3 +1,4 @@
+using ResourceHelper = Torvolio.PlugIns.Converter.ResourceHelper;
 using Torvolio;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
@@ -268,7 +269,7 @@ namespace TorvolioObjectScaling
 		{
 			if (initWithDefaults) {
 				CyDialogDefaultsEventArgs ev = new CyDialogDefaultsEventArgs();
-				ev.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.ObjectConvert, this)];
+				ev.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.PlugIn, this)];
 				ReadDefaults(ev);
 				// This runs after ReadDefaults, so a stored DiffuseFactor is always replaced by
 				// 1.0 here. With 1.0, convertObject skips the diffuse change even when
@@ -363,7 +364,7 @@ namespace TorvolioObjectScaling
 				if (cyConfigOption == null) {
 					success = false;
 				} else
-					DropMode = cyConfigOption.Value == null ? DropMode.DropToGeometry : (DropMode)cyConfigOption.Value;
+					DropMode = cyConfigOption.Value == null ? DropMode.Object : (DropMode)cyConfigOption.Value;
 				
 				cyConfigOption = cyConfigCategory.Options["Height"];
 				if (cyConfigOption == null) {

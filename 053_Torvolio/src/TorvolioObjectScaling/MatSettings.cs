@@ -1,3 +1,4 @@
+using ResourceHelper = Torvolio.PlugIns.Converter.ResourceHelper;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
@@ -28,7 +29,7 @@ namespace TorvolioObjectScaling {
 
 			args.ConfigCategory =
 				GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-					CyConfigCategoryType.GlobalPlugInSettings, this)];
+					CyConfigCategoryType.PlugIn, this)];
 			ReadDefaults(args);
 		}
 		#endregion

@@ -1,3 +1,4 @@
+using ResourceHelper = Torvolio.PlugIns.Converter.ResourceHelper;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
@@ -36,7 +37,7 @@ namespace TorvolioObjectScaling {
 
 			args.ConfigCategory =
 				GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-					CyConfigCategoryType.GlobalPlugInSettings, this)];
+					CyConfigCategoryType.PlugIn, this)];
 			// ReadDefaults is virtual and runs while the object is being built. Its result is
 			// ignored, so a missing category simply keeps the field defaults.
 			ReadDefaults(args);

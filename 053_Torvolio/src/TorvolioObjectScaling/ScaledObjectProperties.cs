@@ -1,3 +1,4 @@
+using ResourceHelper = Torvolio.PlugIns.Converter.ResourceHelper;
 using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;

@@ -1,3 +1,4 @@
+using ResourceHelper = Torvolio.PlugIns.Converter.ResourceHelper;
 using System;
 using System.Collections;
 using System.Windows.Forms;

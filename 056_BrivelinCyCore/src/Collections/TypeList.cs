@@ -150,6 +150,19 @@ namespace Torvolio.CyCore.Collections
 
 		public bool Contains(Type value) { return this.IndexOf(value) >= 0; }
 
+		/// <summary>
+		/// With checkBaseTypes also true when the list holds a base class or interface of the type.
+		/// </summary>
+		public bool Contains(Type value, bool checkBaseTypes)
+		{
+			if (!checkBaseTypes || value == null) return this.Contains(value);
+			for (int i = 0; i < this.count; i++)
+			{
+				if (this.items[i] != null && this.items[i].IsAssignableFrom(value)) return true;
+			}
+			return false;
+		}
+
 		public int IndexOf(Type value)
 		{
 			for (int i = 0; i < this.count; i++)

@@ -151,6 +151,18 @@ namespace Torvolio.CyCore.Collections
 
 		public bool Contains(IView value) { return this.IndexOf(value) >= 0; }
 
+		/// <summary>
+		/// The view whose <see cref="IView.ViewGuid"/> is the key; null when none is.
+		/// </summary>
+		public IView GetByKey(Guid viewGuid)
+		{
+			for (int i = 0; i < this.count; i++)
+			{
+				if (this.items[i] != null && this.items[i].ViewGuid == viewGuid) return this.items[i];
+			}
+			return null;
+		}
+
 		public int IndexOf(IView value)
 		{
 			for (int i = 0; i < this.count; i++)

@@ -60,6 +60,22 @@ namespace Torvolio.CyCore.Collections
 			}
 		}
 
+		/// <summary>
+		/// True when at least one of the sub type flags is not set.
+		/// </summary>
+		public bool HasUncheckedFlags
+		{
+			get { return Array.IndexOf(this.flags, false) >= 0; }
+		}
+
+		/// <summary>
+		/// Takes the flag values of another sub type; flags beyond the shorter length stay.
+		/// </summary>
+		public void CopyFlagValuesFrom(VisibilitySubType source)
+		{
+			Array.Copy(source.flags, this.flags, Math.Min(source.flags.Length, this.flags.Length));
+		}
+
 		public object Clone()
 		{
 			return new VisibilitySubType(this);

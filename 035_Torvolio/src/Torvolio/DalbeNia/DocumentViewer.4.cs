@@ -503,7 +503,7 @@ namespace Torvolio.DalbeNia
 			//attempt to close this one
 			Document tempDoc = node.Tag as Document;
 
-			CyCore.Application.DocManager.CloseDocument(CyCore.Application.MDIParent, tempDoc);
+			CyCore.Application.DocManager.CloseDocument(CyCore.Application.MDIWindow, tempDoc);
 		} 
 		
 		private void CloseViewNode(UltraTreeNode node)
@@ -524,7 +524,7 @@ namespace Torvolio.DalbeNia
 					if (hv != null)
 						hv.HardCloseView = true;
 						
-					tempDocManager.CloseView(tempView);
+					CyCore.Application.MDIParent.CloseView(tempView);
 					
 					// Uses the document captured before the close, since the view itself is gone
 					// by now.
@@ -717,8 +717,8 @@ namespace Torvolio.DalbeNia
 				{
 					// View managers are disabled during the update and put back to the state
 					// DisableAllViewMans returned. Views update only when the dialog ends with OK.
-					bool wasEnabled = a.Document.DisableAllViewMans(ViewManEnableToggleFlags.ToggleViewMans);
-					a.Document.UpdateAllViews(ViewUpdateReason.PropertiesChanged, CyCore.Application.ActiveViewMap);
+					bool wasEnabled = a.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+					a.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, CyCore.Application.ActiveViewMap);
 					a.Document.EnableAllViewMans(wasEnabled);
 				}
 				

@@ -151,7 +151,7 @@ namespace Torvolio.DalbeNia
 					isUpdating = false;
 				}
 			}
-			else if (args.Description == BaseObjectEventDescription.ValuesChanged)
+			else if (args.Description == BaseObjectEventDescription.ObjectUndoChanged)
 			{
 				#region FoilSetCurrent
 				// This event only for
@@ -247,7 +247,7 @@ namespace Torvolio.DalbeNia
 				}
 				#endregion
 			}
-			else if (args.Description == BaseObjectEventDescription.ObjectRemoved)
+			else if (args.Description == BaseObjectEventDescription.ObjectDocRemoved)
 			{
 				#region ObjectRemoved
 				BBuilding oldBuild = args.Sender as BBuilding;
@@ -294,7 +294,7 @@ namespace Torvolio.DalbeNia
 				}
 				#endregion
 			}
-			else if (args.Description == BaseObjectEventDescription.ObjectAdded)
+			else if (args.Description == BaseObjectEventDescription.ObjectDocInserted)
 			{
 				#region ObjectAdded
 				BBuilding build = args.Sender as BBuilding;
@@ -761,7 +761,7 @@ namespace Torvolio.DalbeNia
                             // has the tool key as text, it ends up in none.
                             removeViewCat?.ViewGuidList.Remove(view.ViewGuid);
                             // Add View to new ViewCategory
-							ViewCategory newViewCat = Application.ActiveDocument.ViewCategories.Find(t => t.CategoryText == e.Tool.Key);
+							ViewCategory newViewCat = Application.ActiveDocument.ViewCategories.Find(t => t.ViewCategoryName == e.Tool.Key);
 							newViewCat?.ViewGuidList.Add(view.ViewGuid);
 
 							RefreshDocumentNode(Application.ActiveDocument);

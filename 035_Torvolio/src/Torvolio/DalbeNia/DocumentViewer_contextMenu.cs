@@ -71,7 +71,7 @@ namespace Torvolio.DalbeNia
                     // BaseLevel, which may have been edited in the dialog.
                     global::Torvolio.CaltaRa.Model.BStory story = new global::Torvolio.CaltaRa.Model.BStory(document,
                         (global::Torvolio.CaltaRa.Model.IAECModelNode) building, storyProps, building.Props.BaseLevel, true);
-                    document.Insert((story), (environment).Foil, Document.UndoMode.NoUndo);
+                    document.Insert((story), (environment).Foil, Document.UndoMode.None);
                     environment.AddBuilding(building);
                     building.AddStory(story);
                     // Switches the active view to the new building's first foil so that drawing
@@ -239,7 +239,7 @@ namespace Torvolio.DalbeNia
                     // Refreshes are suspended while the story is added. Afterwards the values
                     // edited in the dialog are copied into the transfer properties, because the
                     // dialog edited storyProps and not transferProps.StoryProps.
-                    bool viewMansDisabled = (building).Document.DisableAllViewMans(ViewManEnableToggleFlags.CauseRefresh);
+                    bool viewMansDisabled = (building).Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                     (transferProps.StoryProps).CopyValuesFrom((storyProps));
                     building.AddStory(transferProps);
                     foreach (global::Torvolio.CyCore.IView view in (building).Document.Views)
@@ -371,7 +371,7 @@ namespace Torvolio.DalbeNia
                 // The view is registered first, and only then are objects inserted, visibility
                 // adjusted and the view zoomed to fit.
                 global::Torvolio.CyCore.Application.DocManager.NewCustomView((apartment).Document, (viewMan), (view), Icon.FromHandle
-                    ((ResourceHelper.LoadBitmap("Apartment_16x16.bmp")).GetHicon()), null);
+                    ((ResourceHelper.LoadBitmap("Apartment_16x16.bmp")).GetHicon()));
                 (viewMan).InsertAllObjects();
                 (viewMan).AdjustVisibility();
                 ((viewMan).ViewMap as global::Torvolio.CyCore.IViewMapGeo)?.ZoomAll();
@@ -426,10 +426,10 @@ namespace Torvolio.DalbeNia
                             viewMan.ViewVisibilities.ExcludedFoils.Add(foil);
                         }
                         viewMan.AdjustVisibility();
-                        viewMan.ViewMap.UpdateView(ViewUpdateReason.ObjectDataModified, (viewMan.ViewMap));
+                        viewMan.ViewMap.UpdateView(ViewUpdateReason.InvalidateView, (viewMan.ViewMap));
                     }
                 }
-                (story).Document.Insert((foil), (null), Document.UndoMode.SelfUndo);
+                (story).Document.Insert((foil), (null), Document.UndoMode.CreateItem);
                 story.AddFoil(foil);
                 // The story that received the foil becomes current so that the new active foil
                 // belongs to the current story.
@@ -457,7 +457,7 @@ namespace Torvolio.DalbeNia
                 {
                     return;
                 }
-                (foilShell).Document.Insert((subShell), (null), Document.UndoMode.SelfUndo);
+                (foilShell).Document.Insert((subShell), (null), Document.UndoMode.CreateItem);
                 // Added only when not already present, so the shell never lists the sub-shell
                 // twice.
                 if (!(foilShell).BaseObjectList.Contains((subShell)))

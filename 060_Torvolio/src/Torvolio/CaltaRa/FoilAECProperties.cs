@@ -13,7 +13,7 @@ namespace Torvolio.CaltaRa
 	/// <summary>Object properties for building storeys (Floors).</summary>
 	[Serializable]
 	[ClassVersion( 15 ) ]
-	public class FoilAECProperties : BaseProperties, ICyDialogPageProvider
+	public class FoilAECProperties : FoilProperties, ICyDialogPageProvider
 	{
 		#region Fields
 

@@ -19,7 +19,7 @@ namespace Torvolio.CaltaRa
 	/// Property set of a BFoilSubShell. It also adds its own page to the properties dialog.
 	/// </summary>
 	[Serializable]
-	public class FoilSubShellProperties : CyCore.BaseProperties, ICyDialogPageProvider
+	public class FoilSubShellProperties : FoilProperties, ICyDialogPageProvider
 	{
 		#region Construction and Destruction
 

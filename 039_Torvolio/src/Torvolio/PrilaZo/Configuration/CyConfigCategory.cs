@@ -137,6 +137,43 @@ namespace Torvolio.PrilaZo.Configuration
             this.Options[key, true].Value = value;
         }
 
+        /// <summary>
+        /// The option <paramref name="key"/> of the sub category <paramref name="category"/>, or
+        /// <paramref name="defaultValue"/> when there is none.
+        /// </summary>
+        public object this[string category, string key, object defaultValue]
+        {
+            get
+            {
+                CyConfigCategory sub = this.FindCategory(category);
+                CyConfigOption option = sub == null ? null : sub.Options[key];
+                if (option == null || option.Value == null)
+                    return defaultValue;
+                if (defaultValue == null || defaultValue.GetType().IsInstanceOfType(option.Value))
+                    return option.Value;
+                try
+                {
+                    Type type = defaultValue.GetType();
+                    return type.IsEnum ? Enum.ToObject(type, option.Value)
+                        : Convert.ChangeType(option.Value, type, System.Globalization.CultureInfo.InvariantCulture);
+                }
+                catch (Exception)
+                {
+                    return defaultValue;
+                }
+            }
+        }
+
+        /// <summary>
+        /// The option <paramref name="key"/> of the sub category <paramref name="category"/> (null when
+        /// there is none); setting it creates the category and the option as needed.
+        /// </summary>
+        public object this[string category, string key]
+        {
+            get { return this[category, key, null]; }
+            set { this.Categories[category, true].SetValue(key, value); }
+        }
+
         /// <summary>Finds a sub category by its name or its path of names (separated by '\').</summary>
         public CyConfigCategory FindCategory(string keyOrPath)
         {

@@ -188,17 +188,17 @@ namespace Torvolio.PlugIns.Converter
 			lblLoadingResult.Visible = false;
 			lblWaitWriting.Visible = false;
             
-            if (sceneGraphTree.Editor != null && sceneGraphTree.Editor.ObjectMaterialChanged)
+            if (sceneGraphTree.Editor != null && sceneGraphTree.Editor.IsDirty)
 			{
 				DialogResult res = MessageBox.Show(ResourceHelper.GetString("msgSaveObject"), ResourceHelper.GetString("strSaveObjectTitle"), MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question);
 
 				if (res == DialogResult.Yes)
 				{
-					sceneGraphTree.Editor.SaveObject();
+					sceneGraphTree.Editor.ApplyAndSave();
 				}
 				if (res == DialogResult.No)
 				{
-					sceneGraphTree.Editor.ObjectMaterialChanged = false;
+					sceneGraphTree.Editor.IsDirty = false;
 				}
 				if (res == DialogResult.Cancel)
 				{
@@ -520,7 +520,7 @@ namespace Torvolio.PlugIns.Converter
 
         private void sceneGraphTree_ObjectChanged(object sender)
         {
-            if (Path.GetExtension(sceneGraphTree.Editor.Filename).ToLower() == ".cyg")
+            if (Path.GetExtension(sceneGraphTree.Editor.FilePath).ToLower() == ".cyg")
                 btnSaveObject.Enabled = true;
         }
 
@@ -573,25 +573,25 @@ namespace Torvolio.PlugIns.Converter
                 switch (buttonClicked)
                 {
                     case PreviewButton.GouroudTextured:
-                        TorvolioPreview.DisplayMode = DisplayMode.GouraudShaded;
+                        TorvolioPreview.DisplayMode = DisplayMode.GouraudTextured;
                         crtButton.Checked = true;
                         break;
                     case PreviewButton.FlatTextured:
-                        TorvolioPreview.DisplayMode = DisplayMode.FlatShadedTextured;
+                        TorvolioPreview.DisplayMode = DisplayMode.FlatTextured;
                         crtButton.Checked = true;
                         break;
                     case PreviewButton.FlatShaded:
-                        TorvolioPreview.DisplayMode = DisplayMode.FlatShaded;
+                        TorvolioPreview.DisplayMode = DisplayMode.Flat;
                         crtButton.Checked = true;
                         break;
 
                     case PreviewButton.DisplayModeWire:
-                        TorvolioPreview.DisplayMode = DisplayMode.WireFrame;
+                        TorvolioPreview.DisplayMode = DisplayMode.Wire;
                         crtButton.Checked = true;
                         break;
 
                     case PreviewButton.DisplayModeHiddenWire:
-                        TorvolioPreview.DisplayMode = DisplayMode.HiddenWireFrame;
+                        TorvolioPreview.DisplayMode = DisplayMode.HiddenLine;
                         crtButton.Checked = true;
                         break;
                     case PreviewButton.ShowFaceNormals:
@@ -664,7 +664,7 @@ namespace Torvolio.PlugIns.Converter
             SaveObject.InitialFolder = new Torvolio.PrilaZo.IO.FileSystemFolder(lastSaveFileAsPath);
             if (SaveObject.ShowDialog(this.ParentForm) == System.Windows.Forms.DialogResult.OK)
             {
-                sceneGraphTree.Editor.Filename = SaveObject.ChosenFile;
+                sceneGraphTree.Editor.FilePath = SaveObject.ChosenFile;
                 string ext = Path.GetExtension(SaveObject.ChosenFile);
                 lastSaveFileAsPath = Path.GetDirectoryName(SaveObject.ChosenFile);
                 Converter.Settings["LastPathes", "SaveAs"] = lastSaveFileAsPath;
@@ -700,8 +700,8 @@ namespace Torvolio.PlugIns.Converter
 
                     if (torvolioPreview.CurrentObject == null)
                     {
-                        sceneGraphTree.Editor.ObjectMaterialChanged = !TorvolioPreview.Scene.SaveAsObject(SaveObject.ChosenFile);
-                        sceneGraphTree.Editor.Reload();
+                        sceneGraphTree.Editor.IsDirty = !TorvolioPreview.Scene.SaveAsObject(SaveObject.ChosenFile);
+                        sceneGraphTree.Editor.RefreshEmbeddedChunks();
                     }
                     else
                     {
@@ -872,19 +872,19 @@ namespace Torvolio.PlugIns.Converter
             if (sceneGraphTree.VisuPreview == null)
                 return;
             if (!Torvolio.PrilaZo.IO.IOManager.IsDirWriteable(
-                              Path.GetDirectoryName(sceneGraphTree.Editor.Filename), true, null))
+                              Path.GetDirectoryName(sceneGraphTree.Editor.FilePath), true, null))
                 return;
             try
             {
                 this.Cursor = Cursors.WaitCursor;
-                string tmpStr = sceneGraphTree.Editor.Filename;
+                string tmpStr = sceneGraphTree.Editor.FilePath;
                     // The extension is replaced by ".cyg" from the last dot onward; a name without
                     // a dot makes LastIndexOf return -1 and Substring throw, which is reported as
                     // a failed conversion.
-                    sceneGraphTree.Editor.Filename = tmpStr.Substring(0, tmpStr.Length - (tmpStr.Length - tmpStr.LastIndexOf("."))) + ".cyg"; 
+                    sceneGraphTree.Editor.FilePath = tmpStr.Substring(0, tmpStr.Length - (tmpStr.Length - tmpStr.LastIndexOf("."))) + ".cyg"; 
 
 
-				if (File.Exists(sceneGraphTree.Editor.Filename))
+				if (File.Exists(sceneGraphTree.Editor.FilePath))
                 {
 
 					DialogResult res = MessageBox.Show(ResourceHelper.GetString("strObjectFileExists"), ResourceHelper.GetString("strTitleObjectFileExists"), MessageBoxButtons.YesNo);
@@ -896,12 +896,12 @@ namespace Torvolio.PlugIns.Converter
                 // starting a load cannot overlap.
                 lock (torvolioPreview)
                 {
-                    if (sceneGraphTree.Editor.SaveObject())
+                    if (sceneGraphTree.Editor.ApplyAndSave())
                     {
-						System.Windows.Forms.MessageBox.Show(ResourceHelper.GetString("strConvertedObjectHasBeenSaved1") + sceneGraphTree.Editor.Filename +
+						System.Windows.Forms.MessageBox.Show(ResourceHelper.GetString("strConvertedObjectHasBeenSaved1") + sceneGraphTree.Editor.FilePath +
 							ResourceHelper.GetString("strConvertedObjectHasBeenSaved2"), 
 							ResourceHelper.GetString("strConvertTitle"), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
-                        strPathSelected = sceneGraphTree.Editor.Filename;
+                        strPathSelected = sceneGraphTree.Editor.FilePath;
                         EnableDisableMaterialUI();
                         updateListView(false, System.IO.Path.GetFileName(strPathSelected));
                     }
@@ -1291,16 +1291,16 @@ namespace Torvolio.PlugIns.Converter
         
         private void ConvControl_Closing ( object sender, System.ComponentModel.CancelEventArgs e )
 		{
-            if (sceneGraphTree.Editor != null &&  sceneGraphTree.Editor.ObjectMaterialChanged )
+            if (sceneGraphTree.Editor != null &&  sceneGraphTree.Editor.IsDirty )
             {
                 DialogResult res = MessageBox.Show(ResourceHelper.GetString("msgSaveObject"), ResourceHelper.GetString("strSaveObjectTitle"), MessageBoxButtons.YesNo, MessageBoxIcon.Question);
                 if (res == DialogResult.Yes)
                 {
-                    sceneGraphTree.Editor.SaveObject();
+                    sceneGraphTree.Editor.ApplyAndSave();
                 }
                 if (res == DialogResult.No)
                 {
-                    sceneGraphTree.Editor.ObjectMaterialChanged = false;
+                    sceneGraphTree.Editor.IsDirty = false;
                 }
             }
             }
@@ -1428,8 +1428,8 @@ namespace Torvolio.PlugIns.Converter
             // cloned onto every other selected node so none of them share an instance.
             MaterialHandler d = new MaterialHandler(selectedSceneNodes[selectedSceneNodes.Count-1].Material);
 
-            CyListDialog dlgp = new CyListDialog(DialogCreateFlags.Ok | DialogCreateFlags.Cancel | DialogCreateFlags.Apply |
-                Torvolio.CyGUI.Base.DialogCreateFlags.ForceApply | Torvolio.CyGUI.Base.DialogCreateFlags.ForceCancel);
+            CyListDialog dlgp = new CyListDialog(DialogCreateFlags.ApplyButton |
+                Torvolio.CyGUI.Base.DialogCreateFlags.None);
             DialogResult result = dlgp.ShowDialog(this, d);
             if (result == DialogResult.OK)
             {
@@ -1466,7 +1466,7 @@ namespace Torvolio.PlugIns.Converter
                 {
                     if (fileType == CyFileType.Material)
                         sceneNode.Material = SceneManager.LoadMaterial(strPath);
-                    if (fileType == CyFileType.Bitmap)
+                    if (fileType == CyFileType.Image)
                         sceneNode.Material.BaseTexture = SceneManager.LoadTexture(strPath);
                 }
             }
@@ -1475,7 +1475,7 @@ namespace Torvolio.PlugIns.Converter
 			{
                 if (fileType == CyFileType.Material)
                     subHit.Material = SceneManager.LoadMaterial(strPath);
-                if (fileType == CyFileType.Bitmap)
+                if (fileType == CyFileType.Image)
                     subHit.Material.BaseTexture = SceneManager.LoadTexture(strPath);
 			}
 			TorvolioPreview.Redraw();
@@ -1523,7 +1523,7 @@ namespace Torvolio.PlugIns.Converter
             ((ToolStripButton)tbAppearenceStyle.Items[10]).Checked = false;
 
             if (sceneGraphTree.Editor != null)
-                btnSaveObject.Enabled = sceneGraphTree.Editor.ObjectMaterialChanged;
+                btnSaveObject.Enabled = sceneGraphTree.Editor.IsDirty;
            
         }
 
@@ -1532,7 +1532,7 @@ namespace Torvolio.PlugIns.Converter
             foreach (ISceneNode sceneNode in selectedSceneNodes)
                 sceneNode.RevertFaces();
             this.torvolioPreview.InvalidateCaches();
-            this.sceneGraphTree.Editor.ObjectMaterialChanged = true;
+            this.sceneGraphTree.Editor.IsDirty = true;
         }
 
         private void RecalcNormals()
@@ -1540,7 +1540,7 @@ namespace Torvolio.PlugIns.Converter
             foreach (ISceneNode sceneNode in selectedSceneNodes)
                 sceneNode.RecalcNormals();
             this.torvolioPreview.InvalidateCaches();
-            this.sceneGraphTree.Editor.ObjectMaterialChanged = true;
+            this.sceneGraphTree.Editor.IsDirty = true;
         }
 
         private void ApplyTransform()
@@ -1549,7 +1549,7 @@ namespace Torvolio.PlugIns.Converter
             {
                 this.TorvolioPreview.CurrentObject.ApplyTransformToGeometry();
 
-                this.sceneGraphTree.Editor.ObjectMaterialChanged = true;
+                this.sceneGraphTree.Editor.IsDirty = true;
                 this.sceneGraphTree.BuildSceneTree();
                 this.torvolioPreview.InvalidateCaches();
             }
@@ -1561,7 +1561,7 @@ namespace Torvolio.PlugIns.Converter
             {
                 this.TorvolioPreview.CurrentObject.WeldMaterials(true);
 
-                this.sceneGraphTree.Editor.ObjectMaterialChanged = true;
+                this.sceneGraphTree.Editor.IsDirty = true;
 
                 this.sceneGraphTree.BuildSceneTree();
                 this.torvolioPreview.InvalidateCaches();
@@ -1575,7 +1575,7 @@ namespace Torvolio.PlugIns.Converter
             {
                 this.TorvolioPreview.CurrentObject.WeldGeometry();
 
-                this.sceneGraphTree.Editor.ObjectMaterialChanged = true;
+                this.sceneGraphTree.Editor.IsDirty = true;
 
                 this.sceneGraphTree.BuildSceneTree();
                 this.torvolioPreview.InvalidateCaches();
@@ -1619,7 +1619,7 @@ namespace Torvolio.PlugIns.Converter
 
             // Now show dialog for all available light source options
             CyListDialog dlgList = new CyListDialog(
-                DialogCreateFlags.Ok | DialogCreateFlags.Cancel | DialogCreateFlags.ForceCancel);
+                DialogCreateFlags.None);
             
             if (dlgList.ShowDialog(this, properties) == DialogResult.OK)
             {

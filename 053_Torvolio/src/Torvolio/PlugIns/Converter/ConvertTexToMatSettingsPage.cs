@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.Converter
 		protected override UpdateDialogDataResult UpdateDialogData (bool bUpdateDialogData)
 		{
 			if (updatingDialogData)
-				return UpdateDialogDataResult.Processing;
+				return UpdateDialogDataResult.NoOperation;
 
 			updatingDialogData = true;
 
@@ -69,7 +69,7 @@ namespace Torvolio.PlugIns.Converter
 			if (convertTexToMatSettings == null)
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.Ignored;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			UpdateDialogDataResult retVal;
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.Converter
 					convertTexToMatSettings.FileHandle = FileHandling.Replace;
 				}
 
-				retVal       = UpdateDialogDataResult.Updated;
+				retVal       = UpdateDialogDataResult.DataValidated;
 			}
 
 			// Now update the controls on this dialog page
@@ -336,8 +336,8 @@ namespace Torvolio.PlugIns.Converter
 			// Every button flag is passed, so the list dialog shows OK, Cancel, Apply and Help;
 			// the result of the dialog is not used.
 			MaterialHandler MaterialHandler = new MaterialHandler(material);
-			(new CyListDialog(DialogCreateFlags.OKButton|
-							  DialogCreateFlags.CancelButton|
+			(new CyListDialog(DialogCreateFlags.None|
+							  DialogCreateFlags.None|
 							  DialogCreateFlags.ApplyButton|
 							  DialogCreateFlags.HelpButton)).ShowDialog(this, MaterialHandler);	
 		}

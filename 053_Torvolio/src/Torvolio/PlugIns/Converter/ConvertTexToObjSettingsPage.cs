@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.Converter
             // into this method, so a nested call returns at once without touching data or
             // controls.
             if (updatingDialogData)
-                return UpdateDialogDataResult.Nothing;
+                return UpdateDialogDataResult.NoOperation;
             updatingDialogData = true;
             var dlgData = Data as ObjSettings;
             // ReSharper disable once UseIsOperator.1
@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.Converter
                 // The guard flag must be cleared on this early exit as well, or every later call
                 // would return Nothing and the page would never load or save again.
                 updatingDialogData = false;
-                return UpdateDialogDataResult.InvalidDialogData;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             UpdateDialogDataResult result;
             // False copies the settings object into the controls; true copies the controls back
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.Converter
                 numThickness.Value = dlgData.Depth;
                 chkTextureBothSided.Checked = dlgData.BothSided;
                 
-                result = UpdateDialogDataResult.OK;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -139,7 +139,7 @@ namespace Torvolio.PlugIns.Converter
                     dlgData.FileHandle = FileHandling.Keep;
                 if (optReplace.Checked)
                     dlgData.FileHandle = FileHandling.Replace;
-                result = UpdateDialogDataResult.UpdateDone;
+                result = UpdateDialogDataResult.DataValidated;
             }
             // This runs after both directions, so the recursion box always ends up showing the
             // stored value, which in save mode was just written from that same box.
@@ -264,21 +264,21 @@ namespace Torvolio.PlugIns.Converter
             resources.ApplyResources(this.numThickness, "numThickness");
             this.numThickness.MaxValue = 1000;
             this.numThickness.Name = "numThickness";
-            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Numeric;
+            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // numWidth
             // 
             this.numWidth.BackColor = System.Drawing.Color.Transparent;
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = NumericValueType.Numeric;
+            this.numWidth.ValueType = NumericValueType.Common;
             // 
             // numHeight
             // 
             this.numHeight.BackColor = System.Drawing.Color.Transparent;
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = NumericValueType.Numeric;
+            this.numHeight.ValueType = NumericValueType.Common;
             // 
             // lblthickness
             // 

@@ -136,10 +136,10 @@ namespace Torvolio.PlugIns.Converter
 			// Tool 1
 			ToolsData td = new ToolsData(ResourceHelper.GetGuid("Folder"));
 			td.ToolName                   = ResourceHelper.GetString("strExplore");
-			td.ToolType           = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryRelated;
+			td.ToolType           = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
 			td.ToolImageIndex             = _folderImgraw;
 			td.ToolTipText                = td.ToolName;
-			td.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.RibbonGroupRelated;
+			td.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
 			td.SubOrHowTools              = new ToolsDataList();
 			ctd.CategoryTools.Add(td);
 			{
@@ -156,10 +156,10 @@ namespace Torvolio.PlugIns.Converter
 			// Tool 2
 			ToolsData td_texMat = new ToolsData(ResourceHelper.GetGuid("Replacement"));
 			td_texMat.ToolName       = ResourceHelper.GetString("strReplacement");
-			td_texMat.ToolType       = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryRelated;
+			td_texMat.ToolType       = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
 			td_texMat.ToolImageIndex = replacementImg;
 			td_texMat.ToolTipText    = td_texMat.ToolName;
-			td_texMat.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.RibbonGroupRelated;
+			td_texMat.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
 			td_texMat.SubOrHowTools  = new ToolsDataList();
 			ctd.CategoryTools.Add(td_texMat);
 			{
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.Converter
 
 			// The settings category is registered only after the tools are added, so Settings
 			// stays null until Initialize has finished.
-			plugInHost.CategoryAddTools(ctd, ApplicationRibbonTabs.SceneExplorer, ThreeDRibbonGroups.Convert_AI3Ribbon.ToString());
+			plugInHost.CategoryAddTools(ctd, ApplicationRibbonTabs.SceneExplorer, "Convert_AI3Ribbon");
 
 			_settings = (CyConfigCategory)plugInHost.RegisterConfigCategory(this); 
 		}

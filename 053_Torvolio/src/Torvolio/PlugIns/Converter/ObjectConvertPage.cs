@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.Converter
 			// settings.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoChange;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			updatingDialogData = true;
 			ConverterSettings options = base.Data as ConverterSettings;
@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.Converter
 				// The flag is cleared before this early return as well, or every later call would
 				// return NoChange.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.Failed;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			UpdateDialogDataResult result;
 			// false loads the controls from the settings; true writes the controls back into the
@@ -164,16 +164,16 @@ namespace Torvolio.PlugIns.Converter
 				chkRotateZ.Checked = options.RotateZ;
 				switch (options.DropMode)
 				{
-				case DropMode.DROP_MODE_FREE:
+				case DropMode.Object:
 					optPlaceFree.Checked = true;
 					break;
-				case DropMode.DROP_MODE_CEILING:
+				case DropMode.Ceiling:
 					optPlaceFloor.Checked = true;
 					break;
-				case DropMode.DROP_MODE_FLOOR:
+				case DropMode.Floor:
 					optPlaceCeiling.Checked = true;
 					break;
-				case DropMode.DROP_MODE_NONE:
+				case DropMode.None:
 					optPlaceNone.Checked = true;
 					break;
 				}
@@ -193,7 +193,7 @@ namespace Torvolio.PlugIns.Converter
 				// file comes up unchecked, with no message.
 				chkWithDocument.Checked = IsDocumentValid(updateInterface: false);
 				edtDocument.Enabled = chkWithDocument.Checked;
-				result = UpdateDialogDataResult.DialogChanged;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -209,22 +209,22 @@ namespace Torvolio.PlugIns.Converter
 				options.ChangeShininess = chkChangeShininess.Checked;
 				if (optPlaceFree.Checked)
 				{
-					options.DropMode = DropMode.DROP_MODE_FREE;
+					options.DropMode = DropMode.Object;
 				}
 				else if (optPlaceFloor.Checked)
 				{
-					options.DropMode = DropMode.DROP_MODE_CEILING;
+					options.DropMode = DropMode.Ceiling;
 				}
 				else if (optPlaceCeiling.Checked)
 				{
-					options.DropMode = DropMode.DROP_MODE_FLOOR;
+					options.DropMode = DropMode.Floor;
 				}
 				else if (optPlaceNone.Checked)
 				{
-					options.DropMode = DropMode.DROP_MODE_NONE;
+					options.DropMode = DropMode.None;
 				}
 				// DefaultZ is written only in free mode; the other modes keep the stored height.
-				if (options.DropMode == DropMode.DROP_MODE_FREE)
+				if (options.DropMode == DropMode.Object)
 				{
 					options.DefaultZ = numHeight.Value;
 				}
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.Converter
 				options.Shininess = numShininess.Value;
 				options.RotationZ = numRotateObject.Value;
 				options.RotateZ = chkRotateZ.Checked;
-				result = UpdateDialogDataResult.PageChanged;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			// In both directions the settings now match the controls, so enabling can follow the
 			// settings.
@@ -487,7 +487,7 @@ namespace Torvolio.PlugIns.Converter
 			componentResourceManager.ApplyResources(numShininess, "numShininess");
 			numShininess.MaxValue = 1.0;
 			numShininess.Name = "numShininess";
-			numShininess.ValueType = NumericValueType.Percent;
+			numShininess.ValueType = NumericValueType.Percentage;
 			componentResourceManager.ApplyResources(chkWeldMaterials, "chkWeldMaterials");
 			chkWeldMaterials.Name = "chkWeldMaterials";
 			chkWeldMaterials.UseVisualStyleBackColor = true;
@@ -496,7 +496,7 @@ namespace Torvolio.PlugIns.Converter
 			numDiffuseRateIfZero.MaxValue = 1.0;
 			numDiffuseRateIfZero.Name = "numDiffuseRateIfZero";
 			numDiffuseRateIfZero.Value = 0.5;
-			numDiffuseRateIfZero.ValueType = NumericValueType.Percent;
+			numDiffuseRateIfZero.ValueType = NumericValueType.Percentage;
 			componentResourceManager.ApplyResources(chkChangeDiffusePartIfZero, "chkChangeDiffusePartIfZero");
 			chkChangeDiffusePartIfZero.Name = "chkChangeDiffusePartIfZero";
 			chkChangeDiffusePartIfZero.UseVisualStyleBackColor = true;
@@ -505,7 +505,7 @@ namespace Torvolio.PlugIns.Converter
 			numSpecularRate.MaxValue = 1.0;
 			numSpecularRate.Name = "numSpecularRate";
 			numSpecularRate.Value = 0.1;
-			numSpecularRate.ValueType = NumericValueType.Percent;
+			numSpecularRate.ValueType = NumericValueType.Percentage;
 			componentResourceManager.ApplyResources(chkChangeSpecularRate, "chkChangeSpecularRate");
 			chkChangeSpecularRate.Name = "chkChangeSpecularRate";
 			chkChangeSpecularRate.UseVisualStyleBackColor = true;
@@ -525,7 +525,7 @@ namespace Torvolio.PlugIns.Converter
 			componentResourceManager.ApplyResources(numScale, "numScale");
 			numScale.Name = "numScale";
 			numScale.Value = 100.0;
-			numScale.ValueType = NumericValueType.Percent;
+			numScale.ValueType = NumericValueType.Percentage;
 			grpPlace.Controls.Add(optPlaceNone);
 			grpPlace.Controls.Add(optPlaceFloor);
 			grpPlace.Controls.Add(optPlaceFree);

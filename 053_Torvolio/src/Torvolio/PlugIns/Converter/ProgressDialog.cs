@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.Converter
 		{
 			// Any state other than WORKING, or a pending cancel, ends the load. That clears
 			// asyncSink and ends the wait loop in convert.
-			if ((e.State == ThreadBaseState.WORKING) && !cancel) {
+			if ((e.State == ThreadBaseState.Running) && !cancel) {
 				if (asyncBase != null) {
 					updateProgressBar(((SharedProgressData) (asyncBase.Data)).OverallProgress, progressBarCurrent);
 				}
@@ -165,7 +165,7 @@ namespace Torvolio.PlugIns.Converter
 			ISceneNodeLoader selectedLoader = null;
 			// Loaders that can load asynchronously are preferred. The second pass accepts any
 			// loader for the extension.
-			foreach (ILoader loader in IOManager.IORegistry[CyFileType.DirectX].Loaders) {
+			foreach (ILoader loader in IOManager.IORegistry[CyFileType.Mesh].Loaders) {
 				ISceneNodeLoader isceneNodeLoader = (ISceneNodeLoader)loader;
 				if (loader.SupportedFileTypes.IncludesExtension(extension) && isceneNodeLoader.AsynchronousSupport) {
 					selectedLoader = isceneNodeLoader;
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.Converter
 				}
 			}
 			if (selectedLoader == null) {
-				foreach (ILoader loader in IOManager.IORegistry[CyFileType.DirectX].Loaders) {
+				foreach (ILoader loader in IOManager.IORegistry[CyFileType.Mesh].Loaders) {
 					ISceneNodeLoader iSceneNodeLoader = (ISceneNodeLoader) loader;
 					if (loader.SupportedFileTypes.IncludesExtension(extension)) {
 						selectedLoader = iSceneNodeLoader;
@@ -221,7 +221,7 @@ namespace Torvolio.PlugIns.Converter
 			IGroupNode group = 
 			TorvolioPreview.CreateGroup 
 			     ();
-			foreach (IWriter writer in IOManager.IORegistry[CyFileType.DirectX].Writers) {
+			foreach (IWriter writer in IOManager.IORegistry[CyFileType.Mesh].Writers) {
 				ISceneNodeWriter iSceneNodeWriter = (ISceneNodeWriter) writer;
 				if (writer.SupportedFileTypes.IncludesExtension(extension)) {
 					for (int i = 0; i < TorvolioPreview.Scene.Objects.Count; i++) {
@@ -284,7 +284,7 @@ namespace Torvolio.PlugIns.Converter
 					// The file is converted when the target does not exist. When it does exist, it
 					// is converted only if the handling is not UseExisting and either no prompt is
 					// required or the user did not answer No.
-					if (!System.IO.File.Exists(targetFile) || (batchFileData.FileHandle != FileHandling.Ask || MessageBox.Show(ResourceHelper.GetString("msgOverWriteFile").Replace("%s", targetFile), ResourceHelper.GetString("strOverWriteFileTitle"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) != DialogResult.No) && batchFileData.FileHandle != FileHandling.UseExisting) {
+					if (!System.IO.File.Exists(targetFile) || (batchFileData.FileHandle != FileHandling.Ask || MessageBox.Show(ResourceHelper.GetString("msgOverWriteFile").Replace("%s", targetFile), ResourceHelper.GetString("strOverWriteFileTitle"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) != DialogResult.No) && batchFileData.FileHandle != FileHandling.Keep) {
 						TorvolioPreview.Scene.ClearScene();
 						lblCurrentFile.Text = sourceFile;
 						progressBarOverall.Value = i;
@@ -478,11 +478,11 @@ namespace Torvolio.PlugIns.Converter
 			TorvolioPreview.BackgroundColor = Color.FromArgb(65, 105, 225, 255);
 			TorvolioPreview.BackgroundHighColor = Color.FromArgb(127, 127, 255, 0);
 			TorvolioPreview.BackgroundLowColor = Color.FromArgb(0, 102, 0, 0);
-			TorvolioPreview.BackgroundMode = BackgroundMode.BlackBackground;
+			TorvolioPreview.BackgroundMode = BackgroundMode.SingleColor;
 			TorvolioPreview.BackgroundTopColor = Color.FromArgb(0, 0, 102, 0);
 			TorvolioPreview.BackpicURL = "";
 			TorvolioPreview.CurrentObject = null;
-			TorvolioPreview.DisplayMode = DisplayMode.Texture;
+			TorvolioPreview.DisplayMode = DisplayMode.GouraudTextured;
 			TorvolioPreview.DrawSnapGhost = true;
 			TorvolioPreview.FixedLineColor = Color.Black;
 			TorvolioPreview.FixedLines = false;
@@ -499,7 +499,7 @@ namespace Torvolio.PlugIns.Converter
 			TorvolioPreview.Ortho = false;
 			TorvolioPreview.PhiPsiLocked = false;
 			TorvolioPreview.PickRadius = 7.5;
-			TorvolioPreview.RayAntialias = AntialiasMode.Normal;
+			TorvolioPreview.RayAntialias = AntialiasMode.Middle;
 			TorvolioPreview.ShowFaceNormals = false;
 			TorvolioPreview.ShowVertexNormals = false;
 			TorvolioPreview.SnapEditing = false;
@@ -510,7 +510,7 @@ namespace Torvolio.PlugIns.Converter
 			TorvolioPreview.SnapPointsVisible = false;
 			TorvolioPreview.SnapPointTransparency = 0.25;
 			TorvolioPreview.SnapRadius = 0.3;
-			TorvolioPreview.SnapsOn = SnapFlags.Grid | SnapFlags.ObjectSnaps | SnapFlags.GridSnaps | SnapFlags.ObjectBoundingBoxSnaps;
+			TorvolioPreview.SnapsOn = SnapFlags.SnapOnAll;
 			TorvolioPreview.TextureBasePath = "";
 			TorvolioPreview.UIEnabled = true;
 			TorvolioPreview.Zoom = 100.0;

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.Converter
         /// <summary>
         /// Symbols are always built from the unscaled 2D view of the mesh.
         /// </summary>
-        private const Representation2D replacementRepresentation = Representation2D.UnScaled;
+        private const Representation2D replacementRepresentation = Representation2D.MeshObjectsExact;
         private readonly WorkingMode workingMode;
         private bool includeSubfolders;
         private string folder = string.Empty;
@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.Converter
         {
             // Without a registry, loader or writer for scene files the method returns quietly,
             // before any progress dialog is shown.
-            var reg = IOManager.IORegistry[CyFileType.CyFile];
+            var reg = IOManager.IORegistry[CyFileType.Cyg];
             // ReSharper disable PossibleNullReferenceException
             if (reg == null)
                 return;
@@ -216,11 +216,11 @@ namespace Torvolio.PlugIns.Converter
                         // ReSharper restore PossibleNullReferenceException
                         Vector3 minimum = node.GetWorldPosition();
                         var nodeObject = new V2DMeshObject(node, minimum, Matrix4.identityMatrix, LineProperties.Default,
-                                                           V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Moveable,
+                                                           V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Movable,
                                                            replacementRepresentation);
                         nodeObject.Transform(Matrix4.Translation(-minimum));
                         var lines = new V2DMultiLines(nodeObject.MeshLines, nodeObject.LineProps,
-                                                      V2DObjectBehaviorFlags.AllBehaviors);
+                                                      V2DObjectBehaviorFlags.All);
                         var objList = new V2DObjectList(1);
                         objList.Add(lines);
                         var symbol = new PersistentSymbol(objList, null);

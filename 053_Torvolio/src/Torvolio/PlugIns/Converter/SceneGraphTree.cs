@@ -593,12 +593,7 @@ namespace Torvolio.PlugIns.Converter
 
         // Modal dialog: the tree label is updated only once it returns OK.
         CyListDialog dlg = new CyListDialog(
-          DialogCreateFlags.Mixed |
-          DialogCreateFlags.Modal |
-          DialogCreateFlags.OKRemainsOpen |
-          DialogCreateFlags.DeleteButton |
-          DialogCreateFlags.ClearListButton |
-          DialogCreateFlags.AutoAdd);
+          DialogCreateFlags.None);
 
         if (dlg.ShowDialog(this, matHandler) == DialogResult.OK) {
           this.sceneTree.SelectedNode.Text = mat.Name;
@@ -623,9 +618,7 @@ namespace Torvolio.PlugIns.Converter
           lprops.PreviewIndex = lightList.IndexOf(node);
         }
         CyListDialog dlg = new CyListDialog(
-          DialogCreateFlags.Mixed |
-          DialogCreateFlags.Modal |
-          DialogCreateFlags.OKRemainsOpen);
+          DialogCreateFlags.None);
         if (dlg.ShowDialog(this, lprops) == DialogResult.OK) {
           lprops.CopyValuesTo(node);
 

@@ -2354,7 +2354,7 @@ namespace Torvolio.CaltaRa.Elements
     /// </summary>
     /// <param name="treeElement">The element for the modification</param>
     /// <param name="undoMode">The type fo modification</param>
-    public virtual void UpdateBough(AECElement treeElement, Document.UndoMode undoMode)
+    public virtual void UpdateBough(AECElement treeElement, Document.UndoMode undoMode = Document.UndoMode.None)
     {
       if (!this.IsTreeElement && !this.IsPartOfTree)
         return;
@@ -2903,6 +2903,15 @@ namespace Torvolio.CaltaRa.Elements
       CloneChild(clone, elementList);
 
       return elementList;
+    }
+
+    /// <summary>
+    /// Whether the element is left out when its parent is cloned with its children into an object
+    /// group (none by default).
+    /// </summary>
+    public virtual bool Exclude
+    {
+      get { return false; }
     }
 
     /// <summary>

@@ -60,7 +60,7 @@ namespace Torvolio.CaltaRa.Elements
                 BaseProperties prop = o as BaseProperties;
                 if (prop != null
                     && prop.BaseObjectType == holdType
-                    && prop.BaseObjectSubType == BaseObjectType.BaseCeiling)
+                    && prop.BaseObjectSubType == 0)
                 {
                     // Matching properties are cloned here, so this ceiling does not share them
                     // with the caller's list. The second constructor adds them without cloning.
@@ -105,7 +105,7 @@ namespace Torvolio.CaltaRa.Elements
         }
 
         public BaseCeiling(Poly2 poly, IList propsList)
-            : base(null)
+            : base((Document)null)
         {
             Type holdType = typeof(BaseCeiling);
 
@@ -115,7 +115,7 @@ namespace Torvolio.CaltaRa.Elements
                 BaseProperties prop = o as BaseProperties;
                 if (prop != null
                     && prop.BaseObjectType == holdType
-                    && prop.BaseObjectSubType == BaseObjectType.BaseCeiling)
+                    && prop.BaseObjectSubType == 0)
                 {
                     this.objectProps.Add(prop);
                 }
@@ -302,7 +302,7 @@ namespace Torvolio.CaltaRa.Elements
                 return;
             }
 
-            BaseObjectEventArgs args = eventArgs.EventArgs;
+            CyDialogChangeEventArgs args = eventArgs.EventArgs;
 
             switch (args.Reason)
             {

@@ -727,7 +727,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
 
                 // Set texture matrix
-                resultBuilding.TextureMatrixInverted = new Matrix34(new Vector3(), new Vector3(props.Width, 0, 0));
+                resultBuilding.TextureMatrixInverted = new Matrix34(new Vector3(), new Vector3(props.Width, 0, 0), true);
 
                 // Move along the story offset
                 resultBuilding.Translate(-0.5 * props.Width, -0.5 * props.Depth, assignedStory != null && j > 0 ? assignedStory.Building.Stories[j].Level - assignedStory.Building.Stories[startIndex].Level : 0);
@@ -1285,7 +1285,7 @@ namespace Torvolio.CaltaRa.Elements
 
                 // Create roof clip
                 var clipRoof = Solid.Difference(unionSolid, solids[0]);
-                clipRoof.TextureMatrixInverted = new Matrix34(new Vector3(), new Vector3(Props.Width, 0.0, 0.0));
+                clipRoof.TextureMatrixInverted = new Matrix34(new Vector3(), new Vector3(Props.Width, 0.0, 0.0), true);
                 clipRoof.SetMaterialID(Props.Materials[0].VisuMaterialIndex);
 
                 // Intersect roof solid with building

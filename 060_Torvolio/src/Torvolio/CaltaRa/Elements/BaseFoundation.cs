@@ -155,7 +155,7 @@ namespace Torvolio.CaltaRa.Elements
         /// </summary>
         /// <param name="poly"></param>
         /// <param name="propsList"></param>
-        public BaseFoundation(Poly2 poly, IList propsList) : base(null)
+        public BaseFoundation(Poly2 poly, IList propsList) : base((Document)null)
         {
             // Set only foundation properties
             Type bArea = typeof(BaseFoundation);

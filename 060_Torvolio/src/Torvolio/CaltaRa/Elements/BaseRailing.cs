@@ -358,7 +358,7 @@ namespace Torvolio.CaltaRa.Elements
             // below.
             props.CreateDefaultSegment();
 
-            SceneNode terrainObj = (AECManager.GetEnvironment(Document).Terrain.TerrainObject.VisuObject as SceneNode);
+            SceneNode terrainObj = (AECManager.GetEnvironment(Document).Terrain.TerrainObject.GetVisualizationObject() as SceneNode);
 
             // With no segments yet, a full segment rebuild is forced, whatever the caller asked
             // for.
@@ -1404,7 +1404,7 @@ namespace Torvolio.CaltaRa.Elements
                             ISceneNode tmp = baseVisu.Clone(false, false);
                             Vector3 p1 = pp.Points[j];
                             Vector3 p2 = pp.Points[j + 1];
-                            Line2 ln2p = new Line2(p1, p2);
+                            Line2 ln2p = new Line2(new Vector2(p1), new Vector2(p2));
                             double angle = ln2p.Angle;
                             // The line is turned back by its own angle so its length lies along X
                             // for scaling. The node is rotated into place afterwards.

@@ -113,7 +113,7 @@ namespace Torvolio.CaltaRa.Elements
 
 			Poly2 _basePolygon = inputPolygon.Flatten(AxisType.Z);
 			//always we must have the roof is counter-clockwise - this will be used by the ray trace...
-			if(_basePolygon.Winding == Wind.Clockwise)
+			if(_basePolygon.Winding == Util.WindingRule.Clockwise)
 			    _basePolygon.Points.Reverse();
 			RoofStyleProperties _props = new RoofStyleProperties(new Poly3(_basePolygon, height), props);
 			this.objectProps.Add(_props);
@@ -535,23 +535,23 @@ namespace Torvolio.CaltaRa.Elements
 
 		#region Transformation
 
-		internal override void OnAfterTransform(Matrix4 matrix)
+		internal override void OnTransformBeforeRoofStyle(Matrix4 matrix)
 		{
 			RebuildSurfaces();
 		}
-		internal override void ApplyTransform(Matrix4 matrix)
+		internal override void OnTransformAfterRoofStyle(Matrix4 matrix)
 		{
 			RoofStyleProperties roofProps = RoofProps as RoofStyleProperties;
 			if (roofProps != null && roofProps.BasePolygon != null)
 			{
 				// The base polygon points are transformed in place; the surfaces are then
-				// recomputed in OnAfterTransform.
+				// recomputed in OnTransformBeforeRoofStyle.
 				foreach (Vector3 v in roofProps.BasePolygon.Points)
 				{
 					v.Transform(matrix);
 				}
 			}
-			base.ApplyTransform(matrix);
+			base.OnTransformAfterRoofStyle(matrix);
 		}
 		#endregion
 

@@ -197,7 +197,7 @@ namespace Torvolio.CaltaRa.Elements
                 case DialogChangeReason.NonVisualParamChanged:
                     UpdateSolarPanel(false, true, false);
                     break;
-                case DialogChangeReason.VisualHelperChanged:
+                case DialogChangeReason.VisualParamChanged:
                     UpdateSolarPanel(true, true, false);
                     break;
             }

@@ -88,7 +88,7 @@ namespace Torvolio.CaltaRa.Elements {
         /// Constructor used by deserialization methods
         /// </summary>
         /// <param name="bsp">The object property</param>
-        internal BaseSupport(BaseSupportProperties bsp) : base(null) {
+        internal BaseSupport(BaseSupportProperties bsp) : base((Document)null) {
             objectProps.Add(bsp);
             bsp.Materials.InstantiateVisuMaterials(true);
             bsp.Material.UpdateVisuMaterials(visualizationMaterials);
@@ -142,7 +142,7 @@ namespace Torvolio.CaltaRa.Elements {
                 // The ellipse radii are half of width and depth. A 0.6 by 0.4 footprint gives
                 // radii 0.3 and 0.2 around the local origin.
                 Ellipse2 ell2 = new Ellipse2(new Vector2(Vector2.zeroVector), 0.5* supportProps.Width, 0.5 * supportProps.Depth);
-                supportPoly = new Poly3(ell2.Discretize(false, true));
+                supportPoly = new Poly3(ell2.Discretize());
             }
             // The shape is built in local coordinates and only then placed in the world by the
             // element transformation; the order matters.
@@ -845,7 +845,7 @@ namespace Torvolio.CaltaRa.Elements {
                         Ellipse2 ell2 = new Ellipse2(Vector2.zeroVector, 0.5 * supportProps.Width, 0.5 * supportProps.Depth);
                         // This is the length of the discretized polygon, so the value depends on
                         // the discretization and not on an exact ellipse formula.
-                        length = ell2.Discretize(false, true).Length;
+                        length = ell2.Discretize().Length;
                         break;
                     }
             }
@@ -864,7 +864,7 @@ namespace Torvolio.CaltaRa.Elements {
             }
             if (supportProps.SupportType == SupportType.Elliptical) {
                 Ellipse2 ell2 = new Ellipse2(Vector2.zeroVector, 0.5 * supportProps.Width, 0.5 * supportProps.Depth);
-                Poly3 ellipsePoly = new Poly3(ell2.Discretize(false, true), 0);
+                Poly3 ellipsePoly = new Poly3(ell2.Discretize(), 0);
                 ellipsePoly.Transform(transformation.Matrix);
                 return FormulaCreator.CreateLengthResult(ellipsePoly);
             }
@@ -926,7 +926,7 @@ namespace Torvolio.CaltaRa.Elements {
                                     Ellipse2 ell2 = new Ellipse2(new Vector2(Vector2.zeroVector), 0.5 * supportProps.Width, 0.5 * supportProps.Depth);
                                     // This is the side area from the discretized perimeter times
                                     // the height. Top and bottom are excluded.
-                                    sum = ell2.Discretize(false, true).Length * supportProps.Height;
+                                    sum = ell2.Discretize().Length * supportProps.Height;
                                     break;
                                 }
                         }
@@ -989,7 +989,7 @@ namespace Torvolio.CaltaRa.Elements {
                                 }
                             case SupportType.Elliptical: {
                                     Ellipse2 ell2 = new Ellipse2(new Vector2(Vector2.zeroVector), 0.5 * supportProps.Width, 0.5 * supportProps.Depth);
-                                    Poly3 polyBottom = new Poly3(ell2.Discretize(false, true));
+                                    Poly3 polyBottom = new Poly3(ell2.Discretize());
                                     Poly3ExList polyList = new Poly3ExList();
                                     foreach (Line3 e in polyBottom.GetEdges()) {
                                         // Each footprint edge becomes one vertical quad. Its top
@@ -1117,7 +1117,7 @@ namespace Torvolio.CaltaRa.Elements {
                     }
                 case SupportType.Elliptical: {
                         Ellipse2 ell2 = new Ellipse2(new Vector2(Vector2.zeroVector), 0.5 * supportProps.Width, 0.5 * supportProps.Depth);
-                        poly = new Poly3(ell2.Discretize(false, true));
+                        poly = new Poly3(ell2.Discretize());
                         break;
                     }
             }

@@ -40,7 +40,7 @@ namespace Torvolio.CaltaRa.Elements
         protected readonly List<System.Guid> parentGuids;
 
         public BaseSurfaceArea()
-            : base(null)
+            : base((Document)null)
         {
             this.direction = 1;
             this.contours = new Poly3ExList();

@@ -210,10 +210,10 @@ namespace Torvolio.CaltaRa.Elements
                         // higher. Below that the scene is only transformed.
                         this.UpdateWindow(false, (eventArgs.EventArgs.UpdateLevel >= 300), false);
                         break;
-                    case DialogChangeReason.VisualHelperChanged:
+                    case DialogChangeReason.VisualParamChanged:
                         this.UpdateWindow(true, true, false);
                         break;
-                    case DialogChangeReason.TextureTransformed:
+                    case DialogChangeReason.MaterialChanged:
                         // A list change only remaps materials without rebuilding geometry. This
                         // assumes both property sets exist.
                         this.SillProps.Materials.UpdateVisuMaterials(this.visualizationMaterials);

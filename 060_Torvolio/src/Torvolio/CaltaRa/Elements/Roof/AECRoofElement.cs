@@ -952,14 +952,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
             {
                 foreach (RoofCrease crease in section.RoofCreases)
                 {
-                    crease.CalcRoundingEdges();
-                    crease.CreateFillWindow();
+                    crease.UpdateRoofWindowList();
+                    crease.AddRoofWindowHoles();
                 }
             }
         }
 
         /// <summary>
-        /// A section's opposite is the section owning the neighbour across its EdgeInsideEnd edge.
+        /// A section's opposite is the section owning the neighbour across its ridge edge.
         /// If several creases match, the last one wins.
         /// </summary>
         protected virtual void SetOppositeSections()
@@ -982,7 +982,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         {
                             CyRoofSurface surface = poly as CyRoofSurface;
                             {
-                                CyRoofEdge edge = surface.FindEdge(Poly.EdgeDescription.EdgeInsideEnd);
+                                CyRoofEdge edge = surface.FindEdge(CyRoofEdgeInfo.EDGE_Ridge);
                                 if ((Vector3)edge != null && edge.Info.NeighbourSurface != null)
                                 {
                                     CyRoofCreaseBase creasePoly = edge.Info.NeighbourSurface.Crease;
@@ -2221,7 +2221,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 rs.ReferenceEdge.p2.Transform(m);
                 foreach (RoofCrease crease in rs.RoofCreases)
                 {
-                    crease.TransformRoofWindowBase(m);
+                    crease.ResetMatrix(m);
                 }
             }
         }
@@ -2257,17 +2257,17 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 rafterHelpElement = null;
             }
 
-            RoofBoardingDetails roofBoardings = new RoofBoardingDetails(this);
+            AECRoofCladder roofBoardings = new AECRoofCladder(this);
             if (isPreviewObject && RoofProps.ShowSchematically)
             {
-                roofBoardings.CreateRoofSolidBoarding();
+                roofBoardings.CreateRoofSolids();
             }
             else
             {
                 if ((!isPreviewObject || RoofProps.ShowCladdingDetails) && roofBoardings.IsScrewPanel() && withCladdingDetails)
                 {
                     NcTree tree = new NcTree();
-                    roofBoardings.CreateTree(tree.Root);
+                    roofBoardings.CreateMetalParts(tree.Root);
                     SolidObjCollection solidList = tree.CreateSolids();
                     foreach (SolidObj solidObj in solidList)
                     {
@@ -2275,7 +2275,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         // material, and their texture matrix is cleared.
                         if (solidObj.mNcRef != null && solidObj.mNcRef.Typ == 10302)
                         {
-                            Solid solidResulting = RoofBoardingDetails.CreateVisuCarrier(
+                            Solid solidResulting = AECRoofCladder.RebuildSolid(
                                     Matrix34.Invert(solidObj.mMatrix),
                                     solidObj.mMatrix, solidObj.mCySolid, this.matRidgeTile);
                             if (solidResulting != null)
@@ -2293,9 +2293,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
                             AddSolidLow(solidObj.mCySolid);
                         }
                     }
-                    if (roofBoardings.ReferenceFmSolids != null)
+                    if (roofBoardings.MetalTree != null)
                     {
-                        SolidObjCollection solidListFm = roofBoardings.ReferenceFmSolids.CreateSolids();
+                        SolidObjCollection solidListFm = roofBoardings.MetalTree.CreateSolids();
 
                         if (solidListFm.Count > 0)
                         {
@@ -2306,7 +2306,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                             }
                             // The unioned reference solids are cut out of each boarding solid. The
                             // material ID is saved and restored because Difference may change it.
-                            foreach (Solid s in roofBoardings.GetSolids)
+                            foreach (Solid s in roofBoardings.CladdingSolids)
                             {
                                 Solid sClone = (Solid)solidResultingFM.Clone();
                                 int dim = s.GetMaterialID();

@@ -144,7 +144,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 RoofCrease crease = edge.Info.ParentSurface.Crease.CreaseDataReference as RoofCrease;
                 PrincipalCorniceProperties cornice = (crease != null) ? crease.Cornice : null;
 
-                NcPage page = new NcPage(vertBoard, eRefPageTyp.NC_PAGE_XY, false);
+                NcPage page = new NcPage(vertBoard, eRefPageTyp.eCenter, false);
                 Line2 la = section.BaseLine;
                 Vector2 dira = la.p2 - la.p1;
                 RayXYZ rayA = new RayXYZ(false, new Vector3(la.p1.x, la.p1.y, page.matrix.Origin.z), new Vector3(dira.x, dira.y, 0));
@@ -174,7 +174,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     beamNode = node.CreateBeamNode(true,
                         "CAP",
                         mat,
-                        eAxisPosture.POSTURE_RECT,
+                        eAxisPosture.eBottomRight,
                         pA.GetDistanceTo(pB),
                         cornice.BoardWidth,
                         BEAM_HEIGHT,
@@ -195,7 +195,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
                 if (cornice.Typ == ePrincipalCorniceType.Typ1 || (cornice.Typ == ePrincipalCorniceType.Typ3 && hortBoard != null))
                 {
-                    PlanePN maxPlane = new NcPage(hortBoard, eRefPageTyp.NC_PAGE_XZ, true).GetPlaneXY(0);
+                    PlanePN maxPlane = new NcPage(hortBoard, eRefPageTyp.eCenter, true).GetPlaneXZ(0);
                     // The saw is placed only when the board plane is not vertical, since with a
                     // normal z near zero it would not meet the cap at a usable angle.
                     if (Torvolio.CyMath.Util.Abs(maxPlane.Normal.z) > 0.0001)
@@ -270,7 +270,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 true,
                                 "VergeHORIBOARD",
                                 mtx,
-                                eAxisPosture.POSTURE_PLATE_3_FF,
+                                eAxisPosture.eTopRight,
                                 length,
                                 width,
                                 property.BoardWidth,
@@ -298,7 +298,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 true,
                                 "VergeHORIBOARD",
                                 mtx,
-                                eAxisPosture.POSTURE_PLATE_3_FF,
+                                eAxisPosture.eTopRight,
                                 length,
                                 width,
                                 property.BoardWidth,
@@ -310,7 +310,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 true,
                                 "VERTBOARD",
                                 mtx,
-                                eAxisPosture.POSTURE_PLATE_3_FF,
+                                eAxisPosture.eTopRight,
                                 length,
                                 property.BoardWidth,
                                 property.Height,
@@ -341,7 +341,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 // The XZ page of the eaves board gives the cutting plane, so a
                                 // verge board meets the eaves front board flush instead of
                                 // overlapping it.
-                                PlanePN cutter1 = new NcPage(eavesBoard, eRefPageTyp.NC_PAGE_XZ).GetPlaneXY(0);
+                                PlanePN cutter1 = new NcPage(eavesBoard, eRefPageTyp.eCenter).GetPlaneXZ(0);
                                 if (hortBoard != null)
                                     CncSaws.CNC_PlaceSaw(hortBoard, point, cutter1, null, 0, false);
                                 if (vertBoard == null)
@@ -466,7 +466,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 true,
                                 "FRONTBOARD",
                                 mat,
-                                eAxisPosture.POSTURE_PLATE_3_FF,
+                                eAxisPosture.eTopRight,
                                 length,
                                 property.BoardWidth,
                                 property.Height,
@@ -483,7 +483,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                     true,
                                     "ShutteringBottom",
                                     mtx,
-                                    eAxisPosture.POSTURE_RECT,
+                                    eAxisPosture.eBottomRight,
                                     length, diff,
                                     property.BoardWidth,
                                     RoofElement.matPrincipalCornice);
@@ -505,7 +505,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 true,
                                 "FRONTBOARD",
                                 MrxA,
-                                eAxisPosture.POSTURE_PLATE_3_FF,
+                                eAxisPosture.eTopRight,
                                 length,
                                 property.BoardWidth,
                                 height1,
@@ -532,7 +532,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                     true,
                                     "ShutteringBottom",
                                     MrxA,
-                                    eAxisPosture.POSTURE_RECT,
+                                    eAxisPosture.eBottomRight,
                                     length,
                                     width,
                                     property.BoardWidth,
@@ -548,7 +548,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 true,
                                 "FRONTBOARD",
                                 mtx,
-                                eAxisPosture.POSTURE_PLATE_3_FF,
+                                eAxisPosture.eTopRight,
                                 length,
                                 property.BoardWidth,
                                 property.Height,
@@ -570,7 +570,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                     true,
                                     "ShutteringBottom",
                                     mtx,
-                                    eAxisPosture.POSTURE_RECT,
+                                    eAxisPosture.eBottomRight,
                                     length, diff,
                                     property.BoardWidth,
                                     RoofElement.matPrincipalCornice);
