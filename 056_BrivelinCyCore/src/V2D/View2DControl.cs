@@ -469,11 +469,20 @@ namespace Torvolio.CyCore.V2D
 
 		public void EnableUpdate()
 		{
+			this.EnableUpdate(true);
+		}
+
+		/// <summary>
+		/// Ends a <see cref="DisableUpdate"/>; the view is redrawn at the last one only with
+		/// invalidate (false: the caller redraws itself, e.g. by ZoomAll).
+		/// </summary>
+		public void EnableUpdate(bool invalidate)
+		{
 			if (this.updateLock > 0)
 			{
 				this.updateLock--;
 			}
-			if (this.updateLock == 0)
+			if (this.updateLock == 0 && invalidate)
 			{
 				InvalidateView();
 			}

@@ -431,6 +431,14 @@ namespace Torvolio.CyMath.Geo2D
     }
 
     /// <summary>
+    /// With ignoreDirection also true for the same line running the other way (p1 on line.p2).
+    /// </summary>
+    public bool NearEqual(Line2 line, bool ignoreDirection)
+    {
+      return NearEqual(line) || (ignoreDirection && p1.NearEqual(line.p2) && p2.NearEqual(line.p1));
+    }
+
+    /// <summary>
     /// Angle from this line's direction to the other's, counter clockwise positive.
     /// </summary>
     public double GetAngleTo(Line2 line)

@@ -619,7 +619,7 @@ namespace Torvolio.PlugIns.Converter
                         {
                             if( this.converterSettings.ShowDialog(this) == DialogResult.OK )
                             {
-                                sceneGraphTree.Editor.Properties = new ConverterSettings(converterSettings);
+                                sceneGraphTree.Editor.Settings = new ConverterSettings(converterSettings);
                             }
                         }
                         break;

@@ -39,6 +39,11 @@ namespace Torvolio.PlugIns.Converter
 		#endregion
 
 
+		public ConvertTexToMatSettingsPage()
+		{
+			InitializeComponent();
+		}
+
 		#region Dispose
 		protected override void Dispose (bool bDisposing)
 		{

@@ -45,6 +45,11 @@ namespace Torvolio.PlugIns.Converter
         private GroupBox grpExistingFiles;
         private GroupBox grpSettings;
 
+        public ConvertTexToObjSettingsPage()
+        {
+            InitializeComponent();
+        }
+
         /// <summary>
         /// Constructor
         /// </summary>

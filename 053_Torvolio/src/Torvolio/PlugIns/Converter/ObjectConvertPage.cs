@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.Converter
 			}
 			else
 			{
-				InitializePage();
+				InitializeComponent();
 			}
 		}
 
@@ -343,7 +343,7 @@ namespace Torvolio.PlugIns.Converter
 		public override void PostInitialize()
 		{
 			base.PostInitialize();
-			InitializePage();
+			InitializeComponent();
 		}
 
 		private void InitializeComponent()

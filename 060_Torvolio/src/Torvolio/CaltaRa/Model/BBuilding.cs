@@ -1147,8 +1147,8 @@ namespace Torvolio.CaltaRa.Model
                                 // Create new room
                                 BRoom roomClone = new BRoom(Document, newStory, sourceRoom.Contour, null);
                                 roomClone.Props.ObjectName = sourceRoom.Props.ObjectName;
-                                roomClone.SetFoil(newFoil, false, null);
-                                roomClone.Floor.CopyFormDocument(sourceRoom.Floor);
+                                roomClone.Foil = newFoil;
+                                roomClone.Floor.AdoptPropertiesFrom(sourceRoom.Floor);
                                 roomClone.Floor.Thickness = (newStory.Props.FloorHeightPreset);
                                 newFoil.AddBaseObject(roomClone.Floor);
 
@@ -1161,7 +1161,7 @@ namespace Torvolio.CaltaRa.Model
                                 else
                                 {
                                     new BRoomText(Document, roomClone,
-                                        Torvolio.CyCore.Application.ActiveView, BRoom.RoomTextModel);
+                                        Torvolio.CyCore.Application.ActiveView, BRoom.DefaultTextProperties);
                                 }
 
                                 // Tell the new story
@@ -1172,7 +1172,7 @@ namespace Torvolio.CaltaRa.Model
                                 WallSegmentList newSegments = sourceRoom.GetWallSegments(newFoil);
 
                                 // The new contour from segments
-                                roomClone.SetWallSegments(newSegments);
+                                roomClone.AssignWallSegments(newSegments);
 
                                 // Set dependencies of wall segments in the new story to
                                 // each other so that we can move dependant wall segments later.
@@ -1310,7 +1310,7 @@ namespace Torvolio.CaltaRa.Model
                     }
                 }
 
-                foreach (IAECElement element in obs)
+                foreach (AECElement element in obs)
                 {
                     element.AfterNewStoryInserted(newStory);
                 }
