@@ -1,4 +1,4 @@
-using Brivelin.CyCore;
+using Torvolio.CyCore;
 using Brivelin.PlugIns.PsiTherm.Elements;
 
 namespace Brivelin.PlugIns.PsiTherm

@@ -2,32 +2,32 @@ using System;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Licensing;
-using Brivelin.CyCore.Measurement;
-using Brivelin.CyCore.PlugIn;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Licensing;
+using Torvolio.CyCore.Measurement;
+using Torvolio.CyCore.PlugIn;
 using Brivelin.CyCore.Viewing;
-using Brivelin.CyMath;
-using Brivelin.CyPlugIn;
-using Brivelin.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyPlugIn;
+using Torvolio.PrilaZo;
 
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 using Brivelin.PlugIns.PsiTherm.Collections;
 using Brivelin.PlugIns.PsiTherm.Properties;
 
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyCore.Text;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CyCore.Text;
 using Brivelin.CyCore.Capture;
-using Brivelin.CyCore.Guides;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyGUI;
+using Torvolio.CyCore.Guides;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyGUI;
 using Brivelin.CyCore.Grid;
 using Brivelin.CyCore.Databasing;
 using System.Drawing.Imaging;
 
-using Application = Brivelin.CyCore.Application;
+using Application = Torvolio.CyCore.Application;
 
 namespace Brivelin.PlugIns.PsiTherm
 {

@@ -6,23 +6,23 @@ using System.Resources;
 
 using Brivelin.CyMath.Math;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
 using Brivelin.CyCore.Cue;
 using Brivelin.CyCore.Document;
-using Brivelin.CyCore.Licensing;
+using Torvolio.CyCore.Licensing;
 using Brivelin.CyCore.TableData;
 using Brivelin.CyCore.TableData.ExtendedBaseTypes;
 using Brivelin.CyCore.TableData.TableDataElements;
 using Brivelin.CyCore.Templates;
 
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 
-using Brivelin.CyPlugIn;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Drawing;
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Elements;
+using Torvolio.CyPlugIn;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Drawing;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
 using Brivelin.CyAEC.Geometry;
 
 using Brivelin.CyAEC.Output;

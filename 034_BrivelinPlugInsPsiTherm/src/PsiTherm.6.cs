@@ -11,20 +11,20 @@ using Brivelin.PlugIns.PsiTherm.Resources;
 
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyCore.Licensing;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Licensing;
 
-using Brivelin.CyPlugIn;
+using Torvolio.CyPlugIn;
 
-using Application = Brivelin.CyCore.Application;
+using Application = Torvolio.CyCore.Application;
 
 namespace Brivelin.PlugIns.PsiTherm
 {

@@ -10,25 +10,25 @@ using System.Xml;
 using System.Globalization;
 using System.Threading;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Licensing;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Licensing;
 using Brivelin.CyCore.ResourceFiles;
-using Brivelin.CyCore.Settings;
-using Brivelin.CyCore.PlugIn;
+using Torvolio.CyCore.Settings;
+using Torvolio.CyCore.PlugIn;
 using Brivelin.CyCore.Undo;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.V2D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.V2D;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Win32;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Win32;
+using Torvolio.PrilaZo.Configuration;
 
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 
-using Brivelin.CyPlugIn;
+using Torvolio.CyPlugIn;
 
 using Brivelin.CyAEC.Physics;
-using Brivelin.CyAEC.Materials;
+using Torvolio.CaltaRa.Materials;
 using Brivelin.CyAEC.Symbols;
 
 using Brivelin.PlugIns.PsiTherm.Elements;
@@ -39,7 +39,7 @@ using Brivelin.PlugIns.PsiTherm.Elements.Pages;
 using Brivelin.PlugIns.PsiTherm.Forms;
 using Brivelin.PlugIns.PsiTherm.Resources;
 
-using Application = Brivelin.CyCore.Application;
+using Application = Torvolio.CyCore.Application;
 
 namespace Brivelin.PlugIns.PsiTherm
 {

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Resources;
+using CyUtil = Torvolio.PrilaZo;
 
 namespace Brivelin.UpdateTray
 {

@@ -186,7 +186,7 @@ namespace Torvolio.CyCore
 		/// <summary>
 		/// Releases the element's scene node; with disposeBase also the materials taken from it.
 		/// </summary>
-		protected void DisposeVisualizationObject(bool disposeBase)
+		public void DisposeVisualizationObject(bool disposeBase)
 		{
 			if (this.visualizationObject != null)
 			{

@@ -23,13 +23,13 @@ namespace Torvolio.CyCore
 		/// </summary>
 		public static event AddDialogPagesEventHandler AddedDialogPages;
 
-		private Type baseObjectType;
+		protected Type type;
 		protected int subType;
 		protected string objectName;
 
 		protected BaseProperties(Type baseObjectType, int subType)
 		{
-			this.baseObjectType = baseObjectType;
+			this.type = baseObjectType;
 			this.subType = subType;
 			this.objectName = string.Empty;
 		}
@@ -37,7 +37,7 @@ namespace Torvolio.CyCore
 		protected BaseProperties(BaseProperties source)
 			: base(source)
 		{
-			this.baseObjectType = source.baseObjectType;
+			this.type = source.type;
 			this.subType = source.subType;
 			this.objectName = source.objectName;
 		}
@@ -46,7 +46,7 @@ namespace Torvolio.CyCore
 			: base(info, context)
 		{
 			string typeName = info.GetString("BaseObjectType");
-			this.baseObjectType = typeName != null ? Type.GetType(typeName, false) : null;
+			this.type = typeName != null ? Type.GetType(typeName, false) : null;
 			this.subType = info.GetInt32("SubType");
 			this.objectName = info.GetString("ObjectName");
 		}
@@ -56,7 +56,7 @@ namespace Torvolio.CyCore
 		/// </summary>
 		public Type BaseObjectType
 		{
-			get { return this.baseObjectType; }
+			get { return this.type; }
 		}
 
 		public int SubType
@@ -78,7 +78,7 @@ namespace Torvolio.CyCore
 		/// </summary>
 		public string UniqueTypeDescription
 		{
-			get { return this.baseObjectType != null ? this.baseObjectType.FullName : this.GetType().FullName; }
+			get { return this.type != null ? this.type.FullName : this.GetType().FullName; }
 		}
 
 		/// <summary>
@@ -124,7 +124,7 @@ namespace Torvolio.CyCore
 			BaseProperties target = destination as BaseProperties;
 			if (target != null)
 			{
-				target.baseObjectType = this.baseObjectType;
+				target.type = this.type;
 				target.subType = this.subType;
 				target.objectName = this.objectName;
 			}
@@ -133,7 +133,7 @@ namespace Torvolio.CyCore
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			base.GetObjectData(info, context);
-			info.AddValue("BaseObjectType", this.baseObjectType != null ? this.baseObjectType.AssemblyQualifiedName : null);
+			info.AddValue("BaseObjectType", this.type != null ? this.type.AssemblyQualifiedName : null);
 			info.AddValue("SubType", this.subType);
 			info.AddValue("ObjectName", this.objectName);
 		}

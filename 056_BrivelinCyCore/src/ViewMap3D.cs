@@ -638,8 +638,12 @@ namespace Torvolio.CyCore
 						lastDraggedPointInfo = null;
 						return;
                     }
+                    // A click on a mark of the shown 3D measure lets its object edit that length.
+                    if (Measurement.Measures.Measure3DObject.OnNodeClicked(lastPickedObject))
+                    {
+                    }
                     // keep information
-                    if (lastPickedObject != null)
+                    else if (lastPickedObject != null)
                     {
                         bool bShift = (Control.ModifierKeys & Keys.Shift) == Keys.Shift;
                         // select object

@@ -4,9 +4,9 @@ using System.Collections.Generic;
 using System.IO;  //Für Verzeichnise & Files
 using System.Drawing.Imaging;
 
-using Brivelin.PrilaZo;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
 using Brivelin.PlugIns.PsiTherm;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Printout;

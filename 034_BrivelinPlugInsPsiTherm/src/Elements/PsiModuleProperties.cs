@@ -1,17 +1,17 @@
 using System;
 using System.Linq;
 using System.Text;
-using Brivelin.CyCore;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyCore;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
 using System.Windows.Forms;
-using Brivelin.PrilaZo;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.PrilaZo.Configuration;
 using Brivelin.PlugIns.PsiTherm.Resources;
-using Brivelin.CyAEC.Elements;
+using Torvolio.CaltaRa.Elements;
 using Brivelin.PlugIns.PsiTherm.Resources.Obi;
 using Brivelin.PlugIns.PsiTherm.Elements.Obi;
 

@@ -3,17 +3,17 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
 using System.Windows.Forms;
-using Brivelin.PrilaZo;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyAEC.Elements;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CaltaRa.Elements;
 using Brivelin.PlugIns.PsiTherm.V2D;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements

@@ -3,19 +3,19 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
-using Brivelin.CyCore;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyCore;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
 using System.Windows.Forms;
 using System.Drawing;
-using Brivelin.PrilaZo;
-using Brivelin.CyCore.Graphics2D;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore.Graphics2D;
 using System.ComponentModel;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Dragging;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Dragging;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements
 {

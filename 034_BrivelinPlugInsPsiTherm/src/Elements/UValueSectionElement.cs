@@ -2,23 +2,23 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Graphics2D;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics2D;
 using Brivelin.CyCore.Graphics2D.Base;
-using Brivelin.CyCore.Graphics3D;
+using Torvolio.CyCore.Graphics3D;
 using Brivelin.CyCore.Graphics3D.Base;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 using Brivelin.CyGUI.CyTreeViews;
-using Brivelin.PrilaZo;
-using Brivelin.CyAEC.Materials;
-using Brivelin.PrilaZo.Collections;
+using Torvolio.PrilaZo;
+using Torvolio.CaltaRa.Materials;
+using Torvolio.PrilaZo.Collections;
 using Brivelin.CyAEC.Categories;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyAEC;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa;
 using Brivelin.CyAEC.XML;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements

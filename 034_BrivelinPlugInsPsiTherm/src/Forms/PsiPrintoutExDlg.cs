@@ -1,5 +1,5 @@
 using Brivelin.AECPlus.Tools;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Printout;
 using Infragistics.Win.Misc;

@@ -1,5 +1,5 @@
-using Brivelin.CyCore;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Mesh;
 using Brivelin.PlugIns.PsiTherm.Resources;

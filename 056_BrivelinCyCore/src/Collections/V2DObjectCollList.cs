@@ -243,7 +243,11 @@ namespace Torvolio.CyCore.Collections
 		/// </summary>
 		public virtual V2DObjectCollList Copy()
 		{
-			V2DObjectCollList copy = (V2DObjectCollList)this.Clone();
+			// Shallow copy made here, not through the virtual Clone: V2DObjectList.Clone copies
+			// through this method.
+			V2DObjectCollList copy = (V2DObjectCollList)this.MemberwiseClone();
+			copy.items = (V2DObject[])this.items.Clone();
+			copy.isReadOnly = false;
 			for (int i = 0; i < copy.count; i++)
 			{
 				ICloneable element = (object)copy.items[i] as ICloneable;

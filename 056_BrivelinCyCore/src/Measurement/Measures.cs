@@ -15,7 +15,7 @@ namespace Torvolio.CyCore.Measurement
 	/// "HeightMeasurement1"/"HeightMeasurement2": 1 the height mark; "AngleMeasurement": 1 the
 	/// measuring tool of an angle. The right clicks open the properties new measures of that kind take.
 	/// </summary>
-	public static class Measures
+	public static partial class Measures
 	{
 		/// <summary>
 		/// The measure type a how of a family starts; null for the hows that start no measure tool.

@@ -3,25 +3,25 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 	using System;
 	using System.Windows.Forms;
 
-	using Brivelin.CyCore;
-	using Brivelin.CyMath;
-	using Brivelin.CyMath.Geo2D;
-	using Brivelin.CyMath.Geo3D;
-	using Brivelin.CyMath.Collections;
+	using Torvolio.CyCore;
+	using Torvolio.CyMath;
+	using Torvolio.CyMath.Geo2D;
+	using Torvolio.CyMath.Geo3D;
+	using Torvolio.CyMath.Collections;
 
-	using Brivelin.CyGUI.Drawing;
-	using Brivelin.PrilaZo;
-	using Brivelin.CyAEC;
-	using Brivelin.CyAEC.Elements;
+	using Torvolio.CyGUI.Drawing;
+	using Torvolio.PrilaZo;
+	using Torvolio.CaltaRa;
+	using Torvolio.CaltaRa.Elements;
 
-	using Brivelin.CyCore.Collections;
+	using Torvolio.CyCore.Collections;
 	using Brivelin.CyCore.Rendering;
-	using Brivelin.CyCore.V2D;
+	using Torvolio.CyCore.V2D;
 	using Brivelin.CyCore.V2D.Convert;
 	using Brivelin.CyCore.V3D;
-	using Brivelin.CyCore.Dragging;
-	using Brivelin.CyGUI.Base;
-	using Brivelin.CyCore.Text;
+	using Torvolio.CyCore.Dragging;
+	using Torvolio.CyGUI.Base;
+	using Torvolio.CyCore.Text;
 
 
 	[Serializable]

@@ -1,4 +1,4 @@
-using Brivelin.PrilaZo.Attributes;
+using Torvolio.PrilaZo.Attributes;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -6,21 +6,21 @@ using System.Linq;
 using System.Runtime.InteropServices;
 using System.Runtime.Serialization;
 using DraraLio.Fem2DHeat.Plot;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Dragging;
-using Brivelin.CyCore.Text;
-using Brivelin.CyCore.UndoRedo;
-using Brivelin.CyCore.V2D;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Dragging;
+using Torvolio.CyCore.Text;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyCore.V2D;
 using Brivelin.CyCore.V3D;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.PrilaZo;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 {

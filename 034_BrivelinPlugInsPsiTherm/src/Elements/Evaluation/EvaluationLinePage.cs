@@ -1,7 +1,7 @@
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyGUI.Controls.ColorSelection;
-using Brivelin.PrilaZo;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Controls.ColorSelection;
+using Torvolio.PrilaZo;
 using Infragistics.Win.Misc;
 using Infragistics.Win.UltraWinEditors;
 using Infragistics.Win.UltraWinToolTip;

@@ -1,10 +1,10 @@
 using System;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyGUI.Base;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CyGUI.Base;
 using System.Runtime.Serialization;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 {

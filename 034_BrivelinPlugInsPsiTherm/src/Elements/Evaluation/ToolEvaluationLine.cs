@@ -1,11 +1,11 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.PrilaZo;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Cursors;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Cursors;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 {

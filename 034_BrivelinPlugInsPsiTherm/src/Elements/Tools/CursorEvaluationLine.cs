@@ -1,12 +1,12 @@
 using System;
 using System.Windows.Forms;
 using System.Drawing;
-using Brivelin.CyCore;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Tools;
+using Torvolio.CyCore;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Tools;
 using Brivelin.PlugIns.PsiTherm.Elements.Evaluation;
 
 

@@ -1,11 +1,11 @@
 using System.Drawing;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Collections;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Collections;
 using Brivelin.PlugIns.PsiTherm.Elements.FemParts;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 

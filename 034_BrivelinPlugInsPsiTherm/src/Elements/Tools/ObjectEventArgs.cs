@@ -1,5 +1,5 @@
 using System;
-using Brivelin.CyCore;
+using Torvolio.CyCore;
 using Brivelin.PlugIns.PsiTherm.Symbols;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Tools

@@ -1,16 +1,16 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm.Resources;
 using Brivelin.PlugIns.PsiTherm.Documents;
 using Brivelin.PlugIns.PsiTherm.Elements.Settings;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
-using Brivelin.CyCore.Collections;
+using Torvolio.CyCore.Collections;
 using Brivelin.PlugIns.PsiTherm.Elements.DataProcessing;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 

@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.Converter
 
 		private void OnControlChanged(object sender, EventArgs e)
 		{
-			OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.OnInput, e));
+			OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.NonVisualParamChanged, e));
 		}
 	}
 }

@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.Converter
         {
             // Without a registry, loader or writer for scene files the method returns quietly,
             // before any progress dialog is shown.
-            var reg = IOManager.IORegistry[CyFileType.Cyg];
+            var reg = IOManager.IORegistry[CyFileType.Mesh];
             // ReSharper disable PossibleNullReferenceException
             if (reg == null)
                 return;

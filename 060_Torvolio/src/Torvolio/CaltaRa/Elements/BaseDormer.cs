@@ -107,6 +107,19 @@ namespace Torvolio.CaltaRa.Elements
 		}
 
 		/// <summary>
+		/// Adds a copy of a solid of the roof under the dormer to the dormer's solids, in the
+		/// translucent preview material of the roof set (the wall difference material), so the
+		/// preview shows the roof lightly around the dormer.
+		/// </summary>
+		private void AddPreLightCopy(Solid solid)
+		{
+			Solid copy = (Solid)solid.Clone();
+			if (matWallDiffSolid >= 0)
+				copy.SetMaterialID(matWallDiffSolid);
+			AddSolidLow(copy);
+		}
+
+		/// <summary>
 		/// The copy constructor.
 		/// </summary>
 		/// <param name="source">The source object.</param>
@@ -166,9 +179,9 @@ namespace Torvolio.CaltaRa.Elements
 			dormerProps.ParentSection = CreateClonedSectionWithOneSectionRoof(parentSection);
 
 			// calculate reference edge
-			if (dormerProps.CreateRoofSections())
+			if (dormerProps.InitSections())
 			{
-				// The reference edge must be read after CreateRoofSections succeeded and before
+				// The reference edge must be read after InitSections succeeded and before
 				// the position is set, because SetLocalPosition works relative to that edge.
 				InitReferenceEdge(ParentSection.ReferenceEdge);
 				// 0.5 places the dormer at the middle of the reference edge.
@@ -741,7 +754,7 @@ namespace Torvolio.CaltaRa.Elements
 		/// <param name="referenceEdge">The reference edge.</param>
 		private void InitReferenceEdge(Line3 referenceEdge)
 		{
-			DormerProperties.ModifyProps(referenceEdge);
+			DormerProperties.UpdateReferenceEdges(referenceEdge);
 		}
 
 		/// <summary>
@@ -873,7 +886,7 @@ namespace Torvolio.CaltaRa.Elements
 				// up.
 				dormerProps.Clear();
 
-				if (!dormerProps.CreateRoofSections())
+				if (!dormerProps.InitSections())
 					return false;
 
 				// calculate reference edge

@@ -2395,7 +2395,7 @@ namespace Torvolio.CaltaRa.Elements
 					{
 						pitch = roofWindow.ParentRoofCrease.Pitch;
 					}
-					roofWindowProps.AdjustContourToPitch(pitchedPoly, innerDepth, pitch);
+					roofWindowProps.UpdateEdgeSegments(pitchedPoly, innerDepth, pitch);
 					if (!Util.NearZero(refNormalRotation))
 					{
 						pitchedPoly.Rotate(refNormalRotation);
@@ -2651,7 +2651,7 @@ namespace Torvolio.CaltaRa.Elements
 					{
 						pitch = roofWindow.ParentRoofCrease.Pitch;
 					}
-					roofWindowProps.AdjustContourToPitch(pitchedPoly, innerDepth, pitch);
+					roofWindowProps.UpdateEdgeSegments(pitchedPoly, innerDepth, pitch);
 					if (!Util.NearZero(opening.refNormalRotation))
 					{
 						pitchedPoly.Rotate(opening.refNormalRotation);

@@ -165,11 +165,7 @@ namespace Torvolio.CaltaRa.Elements
 			// Property changes and changes to children are handled by this class itself, so in
 			// those cases the roof is reported as not mutable.
 			if (FlagSet.AnyFlagsSet (modification,
-				  Modifications.AssignProperties |
-				  Modifications.Transform |
-				  Modifications.Transform |
-				  Modifications.Transform |
-				  Modifications.Transform))
+				  Modifications.AssignProperties))
 				return false;
 			return true;
 		}
@@ -361,7 +357,7 @@ namespace Torvolio.CaltaRa.Elements
 								this.Document.ViewManRemove(dormer, true);
 								Rebuild();
 								dormer.Rebuild();
-								dormer.UpdateDependents();
+								dormer.RebuildForUpdate();
 								this.Document.ViewManInsert(this, true);
 								this.Document.ViewManInsert(dormer, true);
 							}
@@ -383,7 +379,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			foreach (RoofSection section in RoofProps.RoofSections)
 			{
-				section.ReferencedObjects.Clear();
+				section.Dormers.Clear();
 			}
 		}
 		public override bool PrepareForCopying(bool notifyDereferencedObjects, BaseObjectCollList origs, BaseObjectCollList copies)
@@ -857,7 +853,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
                 // The cached geometry is dropped even when the rebuild failed, so no stale
                 // geometry is served afterwards.
-                this.cachedGeometry = null;
+                this.visualizationObject = null;
 				// Success is judged by the resulting solids, not by the rebuild flag; a rebuild
 				// that produces no solid counts as a failure.
 				return this.solids.Count > 0;

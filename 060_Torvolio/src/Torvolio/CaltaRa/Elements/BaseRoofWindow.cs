@@ -46,7 +46,7 @@ namespace Torvolio.CaltaRa.Elements
 		//##################################################################################################
 
 		public BaseRoofWindow(Document doc, AECElement insertionParent, Transform3D transformation, Vector3 referenceNormal, IList propsList, bool previewObject)
-			: base(doc, null, transformation, referenceNormal)
+			: base(doc, (BaseOpeningElementContour)null, transformation, referenceNormal)
 		{
 			Type objType = typeof(BaseRoofWindow);
 
@@ -540,7 +540,7 @@ namespace Torvolio.CaltaRa.Elements
 			Plane plane = new Plane(Vector3.unitY, new Vector3(0.0, distance, 0.0));
 			Solid insideSolid = new Solid();
 			Solid outsideSolid = new Solid();
-			solid.Split(plane, insideSolid, outsideSolid);
+			solid.Split(plane, insideSolid, outsideSolid, solid.GetMaterialID());
 			solid.Dispose();
 
 			// When inside is true the part on the positive Y side of the plane is returned; the

@@ -8,6 +8,7 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 
 using Torvolio.CyCore;
+using Torvolio.CyCore.Hatchures;
 
 using Torvolio.CaltaRa.Collections;
 
@@ -26,7 +27,7 @@ namespace Torvolio.CaltaRa.Model
 		{
 			this.rooms = new RoomList();
 			this.isEnclosed = true;
-			this.roomRepresentationFillProperties = new FillProperties();
+			this.roomRepresentationFillProperties = new HatchFillProperties();
 		}
 
 		public ApartmentProperties(ApartmentProperties source) : base(source)
@@ -34,7 +35,7 @@ namespace Torvolio.CaltaRa.Model
 			if (source == null)
 				throw new BaseArgumentNullException("source", "Trying to initialize a 'ApartmentProperties' object using a null reference.");
 			this.rooms = new RoomList();
-			this.roomRepresentationFillProperties = new FillProperties();
+			this.roomRepresentationFillProperties = new HatchFillProperties();
 			this.CopyValuesFrom(source);
 		}
 
@@ -43,7 +44,7 @@ namespace Torvolio.CaltaRa.Model
 			: base(info, context)
 		{
 			this.isEnclosed = info.GetBoolean("IsEnclosed");
-			this.roomRepresentationFillProperties = (FillProperties)info.GetValue("RoomRepresentationFillProperties", typeof(FillProperties));
+			this.roomRepresentationFillProperties = new HatchFillProperties((FillProperties)info.GetValue("RoomRepresentationFillProperties", typeof(FillProperties)));
 		}
 
 		#region Members
@@ -69,7 +70,7 @@ namespace Torvolio.CaltaRa.Model
 		/// <summary>
 		/// The fill the apartment's rooms are drawn with.
 		/// </summary>
-		public FillProperties RoomRepresentationFillProperties
+		public HatchFillProperties RoomRepresentationFillProperties
 		{
 			get { return roomRepresentationFillProperties; }
 		}
@@ -81,7 +82,7 @@ namespace Torvolio.CaltaRa.Model
 		[NonSerialized]
 		private RoomList rooms;
 		private bool isEnclosed;
-		private FillProperties roomRepresentationFillProperties;
+		private HatchFillProperties roomRepresentationFillProperties;
 
 		#endregion
 

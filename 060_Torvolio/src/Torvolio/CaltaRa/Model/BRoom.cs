@@ -1564,13 +1564,13 @@ namespace Torvolio.CaltaRa.Model
 
 			if (fellowObjects == null)
 			{
-				fellowObjects = new CyDialogFellowObjectList (this, DialogType.Lite);
+				fellowObjects = new CyDialogFellowObjectList (this, 2);
 			}
 			else
 			{
 				// Only one floor slab fellow is kept. The old one is removed before the current
 				// slab is added.
-				fellowObjects.RemoveByType (typeof (BaseFloor), false);
+				fellowObjects.RemoveByType (typeof (BaseFloor));
 			}
 			fellowObjects.Add (floorSlab);
 		}
@@ -1579,12 +1579,12 @@ namespace Torvolio.CaltaRa.Model
 		{
 			if (fellowObjects == null)
 			{
-				fellowObjects = new CyDialogFellowObjectList (this, DialogType.Lite);
+				fellowObjects = new CyDialogFellowObjectList (this, 2);
 			}
 			else
 			{
 				// Only one text fellow is kept. A null text only removes the old one.
-				fellowObjects.RemoveByType (typeof (BRoomText), false);
+				fellowObjects.RemoveByType (typeof (BRoomText));
 			}
 
 			if (txt != null)
@@ -2053,7 +2053,7 @@ namespace Torvolio.CaltaRa.Model
 
 			// fetch potential obstacles within the room
 			BaseObjectCollList obstacles = environ.GetObjects (ObjectSearchScope.GivenObject,
-				this, null);
+				this, (Type)null);
 			BStory story = Story;
 			if (story != null)
 			{

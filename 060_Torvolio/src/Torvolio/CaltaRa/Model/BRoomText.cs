@@ -60,7 +60,7 @@ namespace Torvolio.CaltaRa.Model
 		{
 			base.OnReconstructReferences();
 			// With no parent after loading, the text is handed to AECManager.DeferredTextUpdates; with a BRoom
-			// parent, the room is told about it again through wp.
+			// parent, the room is told about it again through SetTextFellow.
 			if (this.Parent == null)
 			{
 				AECManager.DeferredTextUpdates.Add(this);
@@ -69,7 +69,7 @@ namespace Torvolio.CaltaRa.Model
 			{
 				if (this.Parent is BRoom)
 				{
-					((BRoom) this.Parent).wp(this);
+					((BRoom) this.Parent).SetTextFellow(this);
 				}
 			}
 		}
@@ -126,18 +126,18 @@ namespace Torvolio.CaltaRa.Model
 					{
 						if (this.Parent is BRoom)
 						{
-							((BRoom) this.Parent).wp(this);
+							((BRoom) this.Parent).SetTextFellow(this);
 						}
 						break;
 					}
 
-					// Tell the room through wq before it is deleted, while the room is still
+					// Tell the room through RemoveTextFellow before it is deleted, while the room is still
 					// reachable through Parent.
 					case BaseObjectEventDescription.ObjectDeleted:
 					{
 						if (this.Parent is BRoom)
 						{
-							((BRoom) this.Parent).wq(this);
+							((BRoom) this.Parent).RemoveTextFellow(this);
 						}
 						break;
 					}

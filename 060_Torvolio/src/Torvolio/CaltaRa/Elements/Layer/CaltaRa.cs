@@ -209,39 +209,39 @@ namespace Torvolio.CaltaRa.Elements.Layer
 					{
 						if (base.BaseObjectType == typeof(BaseStripFoundation))
 						{
-							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFoundationCommon"), single: false, doMethodFireAdd: true);
+							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFoundationCommon"), false, true);
 						}
 						else
 						{
-							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatWallLayerCommon"), single: false, doMethodFireAdd: true);
+							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatWallLayerCommon"), false, true);
 						}
 					}
 					else if (base.BaseObjectType == typeof(BaseCeiling))
 					{
-						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingLayerCommon"), single: false, doMethodFireAdd: true);
+						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatCeilingLayerCommon"), false, true);
 					}
 					else if (base.BaseObjectType == typeof(BaseFloor))
 					{
 						if (i == 0)
 						{
-							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFloorLayerTop"), single: false, doMethodFireAdd: true);
+							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFloorLayerTop"), false, true);
 						}
 						else
 						{
-							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFloorLayerBottom"), single: false, doMethodFireAdd: true);
+							aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFloorLayerBottom"), false, true);
 						}
 					}
 					else if (base.BaseObjectType == typeof(BaseInternalCladding))
 					{
-						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatRoofInternalCladding"), single: false, doMethodFireAdd: true);
+						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatRoofInternalCladding"), false, true);
 					}
 					else if (base.BaseObjectType == typeof(BaseFoundation))
 					{
-						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFoundationCommon"), single: false, doMethodFireAdd: true);
+						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatFoundationCommon"), false, true);
 					}
 					else
 					{
-						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatDefaultLayer"), single: false, doMethodFireAdd: true);
+						aECMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatDefaultLayer"), false, true);
 					}
 
 					if (aECMaterial != null)
@@ -316,7 +316,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
 			}
 
 			layers.Insert(index, new BaseLayer());
-			materials.Insert(index, AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatDefaultLayer"), single: false, doMethodFireAdd: true));
+			materials.Insert(index, AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("aecMatDefaultLayer"), false, true));
 			this.FireUpdateDialog(null);
 			if (this.ThicknessChanged != null)
 			{
@@ -388,13 +388,13 @@ namespace Torvolio.CaltaRa.Elements.Layer
 			}
 
 			// The material is removed together with its layer so the two lists stay aligned by
-			// index. Later layers then have their LayerIndex reduced by one so it still matches
+			// index. Later layers then have their MaterialIndex reduced by one so it still matches
 			// their new position.
 			materials.RemoveAt(index);
 			layers.RemoveAt(index);
 			for (int i = index; i < layers.Count; i++)
 			{
-				layers[i].LayerIndex--;
+				layers[i].MaterialIndex--;
 			}
 			this.FireUpdateDialog(null);
 			if (this.ThicknessChanged != null)

@@ -590,6 +590,18 @@ namespace Torvolio.CaltaRa.Elements.Roof
 			}
 		}
 
+		/// <summary>
+		/// Places the dormer along the parent section's reference edge: its middle at the given
+		/// share of the edge length (0.5: the middle of the edge); the distance from the edge is
+		/// kept. The section reference edges are placed again.
+		/// </summary>
+		internal void SetLocalPosition(double relativePosition)
+		{
+			Line3 edge = ParentSection.ReferenceEdge;
+			localPos.x = relativePosition * edge.Length - 0.5 * Width;
+			UpdateReferenceEdges(edge);
+		}
+
 		public RoofSection ParentSection
 		{
 			get

@@ -167,8 +167,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 // 3, so the subtracted solid always trims it from above.
                 double BEAM_HEIGHT = CyMath.Util.Max(3, (RoofElement.Roof.Max.z - pA.z));
 
-                // When p1 lies away from the edge start, the cap is made with a rectangular
-                // posture; when p1 is the edge start, a circular one.
+                // The cap stands on its axis; at the edge end it lies on the right of the axis,
+                // at the edge start (mirrored corner) on the left.
                 if (p1.GetDistanceTo(edge) > 1e-08)
                 {
                     beamNode = node.CreateBeamNode(true,
@@ -186,7 +186,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         true,
                         "CAP",
                         mat,
-                        eAxisPosture.POSTURE_CIRCULAR,
+                        eAxisPosture.eBottomLeft,
                         pA.GetDistanceTo(pB),
                         cornice.BoardWidth,
                         BEAM_HEIGHT,
