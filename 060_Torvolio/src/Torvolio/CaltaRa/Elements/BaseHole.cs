@@ -533,7 +533,7 @@ namespace Torvolio.CaltaRa.Elements
 					// Other non-standard holes show the convex hull of their plan-view opening
 					// polygons, so concave outlines appear filled out.
 					Poly2 convexHull =
-						openingPolys.Flatten(PlaneType.XY).ConvexHull();
+						openingPolys.Flatten().ConvexHull();
 					convexHull.RemoveUnnecessaryPoints();
 					return new Poly3(convexHull);
 				}

@@ -94,7 +94,7 @@ namespace Torvolio.CaltaRa.Elements
 				ConstructSolidGeometry();
 				visualizationObject = CreateVisualizationObject();
 				room.Story.Props.CladdingThicknessPreset = Thickness;
-				AECManager.ChangeElement(this, changeSegmentation: false);
+				AECManager.ChangeElement(this, false);
 				return;
 			}
 			switch (eventArgs.EventArgs.Reason)

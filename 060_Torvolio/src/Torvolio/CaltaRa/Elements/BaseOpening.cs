@@ -499,8 +499,8 @@ namespace Torvolio.CaltaRa.Elements
 					if (UseOldReshapeBehaviour)
 					{
 						Vector3 position = transformation.ExtractTranslate();
-						double lineParameter;
-						oldLine.OnLineSegment(position, 1e-05, out lineParameter);
+						double lineParameter = 0.0;
+						oldLine.OnLineSegment(position, 1e-05, ref lineParameter);
 						Vector3 newPosition = newLine.CreateCollinearPointEx(lineParameter);
 						newPosition.z = position.z;
 						Vector2 normalPoint = new Vector2(position + refNormal*(0.5*parentDepth));
@@ -525,7 +525,7 @@ namespace Torvolio.CaltaRa.Elements
 						{
 							RemoveOrMoveOpeningsDialog dialog = new RemoveOrMoveOpeningsDialog();
 							dialog.ShowDialog(Application.MDIParent as System.Windows.Forms.IWin32Window);
-							removeOpening = dialog.RemoveOpenings;
+							removeOpening = dialog.RemoveOnly;
 							if (!removeOpening)
 							{
 								Vector2 targetPosition;

@@ -507,7 +507,7 @@ namespace Torvolio.CaltaRa.Elements {
 			mirroredTrans.Mirror(mirrorAxis, true);
 			Matrix4 mirroredMatrix = new Matrix4();
 			// The mirrored rotation is the negated z angle, for 30 degrees it becomes 330.
-			mirroredMatrix.InitRotated(0.0, 0.0, DoubleConstants.two_PI - worldRotation.z);
+			mirroredMatrix.InitRotated(0.0, 0.0, 2.0 * Math.PI - worldRotation.z);
 			mirroredMatrix.PostTranslate(mirroredTrans);
 			// Undoing the current transform first and then applying the mirrored one replaces it
 			// instead of stacking it on top.

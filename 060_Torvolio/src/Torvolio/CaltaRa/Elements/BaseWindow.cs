@@ -40,7 +40,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public BaseWindow(Document doc, AECElement insertionParent, Transform3D transformation,
             Vector3 referenceNormal, System.Collections.IList propsList, bool previewObject)
-            : base(doc, null, transformation, referenceNormal)
+            : base(doc, (BaseOpeningElementContour)null, transformation, referenceNormal)
         {
             Type windowType = typeof(BaseWindow);
 

@@ -39,7 +39,7 @@ namespace Torvolio.CaltaRa.Elements
 		#region Contructor
 		public BaseWindowConstruction(Document doc, AECElement insertionParent, 
 			Transform3D transformation, Vector3 referenceNormal, IList propsList, bool previewObject)
-			: base(doc, null, transformation, referenceNormal)
+			: base(doc, (BaseOpeningElementContour)null, transformation, referenceNormal)
 		{
 			Type myType = typeof(BaseWindowConstruction);
 

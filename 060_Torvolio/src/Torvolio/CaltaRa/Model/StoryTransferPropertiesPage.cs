@@ -138,7 +138,7 @@ namespace Torvolio.CaltaRa.Model
 				BBuilding b = sct.SourceStory.Parent as BBuilding;
 				if (b != null)
 				{
-					sct.SourceStory = b.Stories[(string)this.cboSourceStory.SelectedItem];
+					sct.SourceStory = b.Stories[this.cboSourceStory.SelectedIndex];
 				}
 				sct.ObjectTransfer = (StoryTransferProperties.ObjectTransferType)this.optObjectTransfer.Value;
 				sct.FoilTransferAll = (int)this.optFoilTransfer.Value == 0;

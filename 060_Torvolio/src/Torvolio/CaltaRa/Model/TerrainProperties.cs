@@ -26,7 +26,7 @@ namespace Torvolio.CaltaRa.Model
 
 
 		public TerrainProperties() :
-			base(typeof(BTerrain), BaseObjectProperties.TraceFlags.None)
+			base(typeof(BTerrain), 0)
 		{
 		}
 

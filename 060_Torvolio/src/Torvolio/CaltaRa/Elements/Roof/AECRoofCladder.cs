@@ -1095,7 +1095,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				// The beam is shifted sideways by the shift value so the valley line sits where
 				// the two projected halves meet, rather than at the beam's centre.
 				beamMatrix = Matrix34.Translation(0.0, shift, 0.0) * beamMatrix;
-				NcNode valleyNode = parent.CreateBeamNode(true, "valleyMetal", beamMatrix, eAxisPosture.eAP_XPY, valleyRay.Dir.Length, totalWidth, roofElement.RoofProps.CladdingProps.CladdingThickness + roofElement.RoofProps.CladdingProps.ValleyFlushingWidth, roofElement.matCladding);
+				NcNode valleyNode = parent.CreateBeamNode(true, "valleyMetal", beamMatrix, eAxisPosture.eBottomMiddle, valleyRay.Dir.Length, totalWidth, roofElement.RoofProps.CladdingProps.CladdingThickness + roofElement.RoofProps.CladdingProps.ValleyFlushingWidth, roofElement.matCladding);
 				if (valleyNode == null) {
 					return null;
 				}
@@ -1365,9 +1365,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
 										if (!(otherRay.Dir.Length < 0.01)) {
 											cutPlanes[planeCount] = new PlanePN(otherRay.Org + otherRay.Dir * 0.5, Vector3.Normalize(new Vector3(0.0 - otherRay.Dir.y, otherRay.Dir.x, 0.0)));
 											planeCount++;
-											// The left V-cut type is used only when a second plane
-											// from the opposite hip was added.
-											cutType = CncSaws.eVCutTyp.VT_Left;
+											// The V-cut (its type chosen by the saw) is used only when
+											// a second plane from the opposite hip was added.
+											cutType = CncSaws.eVCutTyp.automatic;
 										}
 									}
 									break;
@@ -1464,6 +1464,15 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				Logging.Log(this, ex);
 				return false;
 			}
+		}
+
+		/// <summary>
+		/// True for the sheet claddings that are screwed onto the battens (corrugated and trapezoidal sheets).
+		/// </summary>
+		internal bool IsScrewPanel()
+		{
+			RoofCladdingType type = roofElement.RoofProps.CladdingProps.CladdingType;
+			return type == RoofCladdingType.CorrugatedSheet || type == RoofCladdingType.Trapeze;
 		}
 
 		internal bool CreateMetalParts(NcNode parent)

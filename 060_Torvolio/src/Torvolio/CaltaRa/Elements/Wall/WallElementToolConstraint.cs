@@ -268,13 +268,13 @@ namespace Torvolio.CaltaRa.Elements.Wall
             }
             else
             {
-                double position;
+                double position = 0.0;
                 // These are fractions of the line where half the element still fits. For example,
                 // a width of 1 on a 4-long line keeps the centre between 0.125 and 0.875.
                 double minCorrectNeeded = (0.5 * offsetLength) / lineLength;
                 double maxCorrectNeeded = 1.0 - minCorrectNeeded;
 
-                line.OnLineSegment(point, 1e-05, out position);
+                line.OnLineSegment(point, 1e-05, ref position);
                 if (position < minCorrectNeeded || position > maxCorrectNeeded)
                 {
                     Vector3 constrainedPoint = null;

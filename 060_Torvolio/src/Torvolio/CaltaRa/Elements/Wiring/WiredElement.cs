@@ -415,7 +415,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 					defaultPropertiesAreAttached = false;
 				}
 				// Starts as an empty 3-point poly; RebuildWire sets the route.
-				BaseWire wire = new BaseWire(objectDocument, false, new Poly3(3, false), props as BaseProperties, false, defaultPropertiesAreAttached);
+				BaseWire wire = new BaseWire(objectDocument, false, new Poly3(3, false), props, false, defaultPropertiesAreAttached);
 				RebuildWire(wire, wiredElement);
 				m_wires.Add(wire);
 				// Inserted without undo, so creating a wire never becomes a separate undo step.
