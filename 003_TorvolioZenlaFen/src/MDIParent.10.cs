@@ -372,7 +372,7 @@ namespace Torvolio.ZenlaFen
                         // depend on spView.
                         var view = Application.ActiveView;
                         if (view != null && view.ViewMap != null)
-                            view.ViewMap.UpdateView(ViewUpdateReason.EntireView);
+                            view.ViewMap.UpdateView(ViewUpdateReason.InvalidateView, null);
                         break;
                     }
                 case "Settings":

@@ -3,6 +3,23 @@ using Brivelin.PlugIns.PsiTherm.Elements;
 
 namespace Brivelin.PlugIns.PsiTherm
 {
+  /// <summary>
+  /// The plug-in as other plug-ins reach it (PsiTherm.PsiThermObject): it opens or finds the detail
+  /// of a view, calculates it and saves the document.
+  /// </summary>
+  public interface IPsiTherm
+  {
+    void SaveDocument(bool saveAs);
+
+    void ActivateCatalogPage();
+
+    bool Calculate(IView activeView, bool showResults);
+
+    IPsiDetailElement GetCurrentDetail(IView activeView);
+
+    IPsiDetailElement CreatePsiThermView(IView activeView, double scale);
+  }
+
   public class PsiThermEvents
   {
     public delegate void OnChangeCalculatePropertiesEventHandler(PsiEventArgs args);

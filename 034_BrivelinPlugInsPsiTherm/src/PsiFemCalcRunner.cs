@@ -17,14 +17,13 @@ using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
-using Brivelin.CyCraft;
 using DraraLio.FemMath;
 using Brivelin.PlugIns.PsiTherm.Mesh;
 using Brivelin.PlugIns.PsiTherm.Forms;
 using Brivelin.PlugIns.PsiTherm.Printout;
 using Torvolio.CaltaRa;
 using Brivelin.PlugIns.PsiTherm.L2DMatrix;
-using ZT = Brivelin.PlugIns.PsiTherm.StringObfuscate;
+using ZT = A.ZT;
 
 namespace Brivelin.PlugIns.PsiTherm
 {
@@ -2288,7 +2287,7 @@ namespace Brivelin.PlugIns.PsiTherm
         /// </summary>
         internal bool IsPointOnWindowOrModule(double tx, double ty)
         {
-            Brivelin.CyCore.Collections.BaseObjectCollList myColl = new Brivelin.CyCore.Collections.BaseObjectCollList();
+            Torvolio.CyCore.Collections.BaseObjectCollList myColl = new Torvolio.CyCore.Collections.BaseObjectCollList();
             Vector2 p = new Vector2(tx, ty);
             foreach (FrameRegion fr in femCalc.Frames)
             {
@@ -2347,7 +2346,7 @@ namespace Brivelin.PlugIns.PsiTherm
         private bool IsPointOnWindowOutline(double tx, double ty)
         {
 
-            Brivelin.CyCore.Collections.BaseObjectCollList myColl = new Brivelin.CyCore.Collections.BaseObjectCollList();
+            Torvolio.CyCore.Collections.BaseObjectCollList myColl = new Torvolio.CyCore.Collections.BaseObjectCollList();
             Vector2 p = new Vector2(tx, ty);
             foreach (FrameRegion fr in femCalc.Frames)
             {

@@ -1,10 +1,7 @@
 using Torvolio.CaltaRa;
 using Torvolio.CyCore;
-using Brivelin.CyCore.Base;
 using Torvolio.CyCore.Licensing;
 using Torvolio.CyCore.PlugIn;
-using Brivelin.CyCore.PropertiesTabs;
-using Brivelin.CyCore.Security;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyPlugIn;
 using Torvolio.PrilaZo;
@@ -23,7 +20,6 @@ using Brivelin.PlugIns.PsiTherm.Elements.ColorBar;
 using Brivelin.PlugIns.PsiTherm.Elements.MaterialLegend;
 using Brivelin.PlugIns.PsiTherm.Elements.BoundaryLegend;
 using Brivelin.PlugIns.PsiTherm.Elements;
-using Brivelin.BridaRen;
 using Torvolio.CyGUI.Drawing;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Text;

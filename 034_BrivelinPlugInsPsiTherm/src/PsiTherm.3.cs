@@ -7,7 +7,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Licensing;
 using Torvolio.CyCore.Measurement;
 using Torvolio.CyCore.PlugIn;
-using Brivelin.CyCore.Viewing;
 using Torvolio.CyMath;
 using Torvolio.CyPlugIn;
 using Torvolio.PrilaZo;
@@ -19,12 +18,9 @@ using Brivelin.PlugIns.PsiTherm.Properties;
 
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore.Text;
-using Brivelin.CyCore.Capture;
 using Torvolio.CyCore.Guides;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyGUI;
-using Brivelin.CyCore.Grid;
-using Brivelin.CyCore.Databasing;
 using System.Drawing.Imaging;
 
 using Application = Torvolio.CyCore.Application;
@@ -49,10 +45,10 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 InitUnprotectedd();
 
-                if (Brivelin.CyCore.Application.Version.IsDemo)
-                    return Brivelin.CyCore.Application.Version.TrialDaysLeft;
+                if (Torvolio.CyCore.Application.Version.IsDemo)
+                    return Torvolio.CyCore.Application.Version.TrialDaysLeft;
                 else
-                    return Brivelin.PrilaZo.Win32.SevLockHelper.TrialDaysLeft((ulong)PsiPlugInModul.PlugInModul.LX);
+                    return Torvolio.PrilaZo.Win32.SevLockHelper.TrialDaysLeft((ulong)PsiPlugInModul.PlugInModul.LX);
             }
         }
         /// <summary>
@@ -64,15 +60,15 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 InitUnprotectedd();
 
-                if (Brivelin.CyCore.Application.Version.IsDemo || Brivelin.CyCore.Application.Version.IsViewer)
+                if (Torvolio.CyCore.Application.Version.IsDemo || Torvolio.CyCore.Application.Version.IsViewer)
                     return false;
-                bool result = Brivelin.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
+                bool result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
 
-                if (Brivelin.PrilaZo.Win32.SevLockApi.HasExpired() == 0)
+                if (Torvolio.PrilaZo.Win32.SevLockApi.HasExpired() == 0)
                 {
                     if (this.ReadLicenseFile(null) > 0)
                     {
-                        result = Brivelin.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
+                        result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
 
                         return false;
                     }
@@ -96,16 +92,16 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                if (Brivelin.CyCore.Application.Version.SpecialEditionName != null)
+                if (Torvolio.CyCore.Application.Version.SpecialEditionName != null)
                 {
-                    if (Brivelin.CyCore.Application.Version.BaseModulIsLicensed == false)
+                    if (Torvolio.CyCore.Application.Version.BaseModulIsLicensed == false)
                         return true;
                     else
                         return false;
                 }
                 else
                 {
-                    if (Brivelin.CyCore.Application.Version.IsDemo || Brivelin.CyCore.Application.Version.IsViewer)
+                    if (Torvolio.CyCore.Application.Version.IsDemo || Torvolio.CyCore.Application.Version.IsViewer)
                         return true;
                     else
                         return false;
@@ -138,8 +134,8 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                bool result = Brivelin.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
-                return (int)Brivelin.PrilaZo.Win32.SevLockApi.LastErrorCode();
+                bool result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
+                return (int)Torvolio.PrilaZo.Win32.SevLockApi.LastErrorCode();
             }
         }
         #endregion IPlugIn
@@ -147,7 +143,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
         #region Main-Instance
 
-        void pSAS_PsiTherm_Start(global::Brivelin.CyCore.PlugIn.ProjectStartCategorieEventArgs e)
+        void pSAS_PsiTherm_Start(global::Torvolio.CyCore.PlugIn.ProjectStartCategorieEventArgs e)
         {
             CreatePsiDetail(e, new PsiDetailState() { Modus = ePsiThermModus.psiTherm, ModuleCalcTyp = ePsiThermModuleCalcType.none });
         }
@@ -343,9 +339,9 @@ namespace Brivelin.PlugIns.PsiTherm
 
 
                 TypeList _2DOverlappingTypes = new TypeList();
-                int k = _2DOverlappingTypes.Add(typeof(CyCore.Guides.BGuide));
-                int k1 = _2DOverlappingTypes.Add(typeof(CyCore.Text.BText));
-                int k11 = _2DOverlappingTypes.Add(typeof(CyCore.Text.BChildTextLabel));
+                int k = _2DOverlappingTypes.Add(typeof(Torvolio.CyCore.Guides.BGuide));
+                int k1 = _2DOverlappingTypes.Add(typeof(Torvolio.CyCore.Text.BText));
+                int k11 = _2DOverlappingTypes.Add(typeof(Torvolio.CyCore.Text.BChildTextLabel));
                 int k2 = _2DOverlappingTypes.Add(typeof(BMeasure));
                 int k3 = _2DOverlappingTypes.Add(typeof(BaseLine));
                 int k4 = _2DOverlappingTypes.Add(typeof(BaseInsulationlineTrapez));
@@ -432,17 +428,17 @@ namespace Brivelin.PlugIns.PsiTherm
         internal static void CreateNetAndColorElements(IView view, ViewMapGeo target, PsiDetailElement psiDetail, bool insert)
         {
 
-            PsiNetProperties netProps = Brivelin.CyCore.Application.BaseProps.FindBaseProperties(
+            PsiNetProperties netProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(PsiNetElement), 0, typeof(PsiNetProperties))
                 as PsiNetProperties;
             if (netProps == null)
                 netProps = new PsiNetProperties(typeof(PsiNetElement), 0);
-            PsiColorProperties colorProps = Brivelin.CyCore.Application.BaseProps.FindBaseProperties(
+            PsiColorProperties colorProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(PsiColorElement), 0, typeof(PsiColorProperties))
                 as PsiColorProperties;
             if (colorProps == null)
                 colorProps = new PsiColorProperties(typeof(PsiColorElement), 0);
-            PsiIsoProperties isoProps = Brivelin.CyCore.Application.BaseProps.FindBaseProperties(
+            PsiIsoProperties isoProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(PsiIsoElement), 0, typeof(PsiIsoProperties))
                 as PsiIsoProperties;
             if (isoProps == null)
@@ -464,17 +460,17 @@ namespace Brivelin.PlugIns.PsiTherm
 
 
 
-            HeatFlowColorProperties heatFlowColorProps = Brivelin.CyCore.Application.BaseProps.FindBaseProperties(
+            HeatFlowColorProperties heatFlowColorProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(HeatFlowColorElement), 0, typeof(HeatFlowColorProperties))
                 as HeatFlowColorProperties;
             if (heatFlowColorProps == null)
                 heatFlowColorProps = new HeatFlowColorProperties(typeof(HeatFlowColorElement), 0);
-            HeatFlowIsoProperties heatFlowIsoProps = Brivelin.CyCore.Application.BaseProps.FindBaseProperties(
+            HeatFlowIsoProperties heatFlowIsoProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(HeatFlowIsoElement), 0, typeof(HeatFlowIsoProperties))
                 as HeatFlowIsoProperties;
             if (heatFlowIsoProps == null)
                 heatFlowIsoProps = new HeatFlowIsoProperties(typeof(HeatFlowIsoElement), 0);
-            HeatFlowArrowProperties HeatFlowArrowProps = Brivelin.CyCore.Application.BaseProps.FindBaseProperties(
+            HeatFlowArrowProperties HeatFlowArrowProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(HeatFlowArrowElement), 0, typeof(HeatFlowArrowProperties))
                 as HeatFlowArrowProperties;
             if (HeatFlowArrowProps == null)
@@ -499,12 +495,12 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 if (am >= 0)
                 {
-                    PsiModuleProperties moduleProps = Brivelin.CyCore.Application.BaseProps.FindBaseProperties(
+                    PsiModuleProperties moduleProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                        typeof(PsiModuleElement), 0, typeof(PsiModuleProperties))
                        as PsiModuleProperties;
                     if (moduleProps == null)
                         moduleProps = new PsiModuleProperties(typeof(PsiModuleElement), 0);
-                    PsiModuleElement module = new PsiModuleElement(view.Document, moduleProps, new Brivelin.CyMath.Collections.Poly2ExList());
+                    PsiModuleElement module = new PsiModuleElement(view.Document, moduleProps, new Torvolio.CyMath.Collections.Poly2ExList());
 
                     if (insert)
                         view.Document.InsertExclusively(module, target);
@@ -519,13 +515,13 @@ namespace Brivelin.PlugIns.PsiTherm
 
         static void CreateInitialBasedataPsiDetailView(String title, IView view, ViewMapGeo target, ViewMan2D childViewMan, BView2D childBase, bool createAllAtOnce)
         {
-            Filled2DProperties bouProps = CyCore.Application.BaseProps.FindBaseProperties(
+            Filled2DProperties bouProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(PsiDetailElement), 0, typeof(Filled2DProperties))
                 as Filled2DProperties;
             if (bouProps == null)
                 bouProps = new Filled2DProperties(typeof(PsiDetailElement), 0, Filled2DType.Hull);
 
-            PsiDetailProperties psiDetProps = CyCore.Application.BaseProps.FindBaseProperties(
+            PsiDetailProperties psiDetProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(PsiDetailElement), 0, typeof(PsiDetailProperties))
                 as PsiDetailProperties;
             if (psiDetProps == null)
@@ -600,7 +596,7 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 bool disabled = false;
 
-                if (Brivelin.CyCore.Application.ActiveViewMan is ViewMan2D)
+                if (Torvolio.CyCore.Application.ActiveViewMan is ViewMan2D)
                 {
                     string caption = ResourceHelper.GetString(112);
                     DialogResult res = MessageBox.Show(ResourceHelper.GetString(117),

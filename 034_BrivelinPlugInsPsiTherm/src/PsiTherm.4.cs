@@ -4,17 +4,10 @@ using System.Drawing.Printing;
 using System.Windows.Forms;
 using System.Resources;
 
-using Brivelin.CyMath.Math;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Brivelin.CyCore.Cue;
-using Brivelin.CyCore.Document;
 using Torvolio.CyCore.Licensing;
-using Brivelin.CyCore.TableData;
-using Brivelin.CyCore.TableData.ExtendedBaseTypes;
-using Brivelin.CyCore.TableData.TableDataElements;
-using Brivelin.CyCore.Templates;
 
 using Torvolio.CyGUI.Base;
 
@@ -23,10 +16,7 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Drawing;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
-using Brivelin.CyAEC.Geometry;
 
-using Brivelin.CyAEC.Output;
-using Brivelin.CyAEC.Output.Printing;
 
 using Brivelin.PlugIns.PsiTherm.Forms;
 using Brivelin.PlugIns.PsiTherm;
@@ -35,8 +25,6 @@ using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Text;
 using Brivelin.PlugIns.PsiTherm.Elements.Evaluation;
 using Brivelin.PlugIns.PsiTherm.Elements.SingleValue;
-using DraraLio.Materials;
-using DraraLio.Math3D;
 using DraraLio.FVM;
 using Brivelin.PlugIns.PsiTherm.PdfReport;
 
@@ -51,7 +39,7 @@ namespace Brivelin.PlugIns.PsiTherm
         /// Brief:
         /// To get psi or temperature drawing
         /// </summary>
-        internal bool CreatePsiCalcDrawing(Brivelin.CyCore.IView view, bool withFemOutput, bool doRecalculation)
+        internal bool CreatePsiCalcDrawing(Torvolio.CyCore.IView view, bool withFemOutput, bool doRecalculation)
         {
             // Without a view that has a document there is no drawing to find the detail element
             // in, so the method reports failure before the license check.
@@ -73,7 +61,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 // The view foil is cast with "as", so a foil that is not a BView2D yields null and
                 // the dereference throws; that exception ends in the catch below and the method
                 // returns false.
-                PsiDetailElement detailElem = PsiDetailElement.Find((view.ViewMap.ViewFoil as Brivelin.CyCore.BView2D).BaseObjectList);
+                PsiDetailElement detailElem = PsiDetailElement.Find((view.ViewMap.ViewFoil as Torvolio.CyCore.BView2D).BaseObjectList);
                 if (detailElem == null)
                 {
                     MessageBox.Show(ResourceHelper.GetString(csStringResources.STR_PSI_DETAIL_ELEMENT_DOES_NOT_EXISTS)); 
@@ -147,7 +135,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             }
                             else
                             {
-                                Brivelin.CyCore.Document.ShowFunctionNotAvailable();
+                                Torvolio.CyCore.Document.ShowFunctionNotAvailable();
                             }
                             break;
 
@@ -161,7 +149,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             }
                             else
                             {
-                                Brivelin.CyCore.Document.ShowFunctionNotAvailable();
+                                Torvolio.CyCore.Document.ShowFunctionNotAvailable();
                             }
                             break;
 
@@ -189,7 +177,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 {
                     // Stored base properties for the element type are used as defaults; if none
                     // exist, fresh properties with index 0 are created.
-                    PsiColorProperties baseProps = (PsiColorProperties)(Brivelin.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiColorElement), 0, typeof(PsiColorProperties)));
+                    PsiColorProperties baseProps = (PsiColorProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiColorElement), 0, typeof(PsiColorProperties)));
                     if (baseProps == null) baseProps = new PsiColorProperties(typeof(PsiColorElement), 0);
                     PsiColorElement colorElem = new PsiColorElement(detailElem.Document, baseProps);
                     // The element is inserted into the document before it is registered as a child
@@ -201,7 +189,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 // add isotherms element
                 if (psiIsoElemsList.Count < 1)
                 {
-                    PsiIsoProperties baseProps = (PsiIsoProperties)(Brivelin.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiIsoElement), 0, typeof(PsiIsoProperties)));
+                    PsiIsoProperties baseProps = (PsiIsoProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiIsoElement), 0, typeof(PsiIsoProperties)));
                     if (baseProps == null) baseProps = new PsiIsoProperties(typeof(PsiIsoElement), 0);
                     PsiIsoElement isoElem = new PsiIsoElement(detailElem.Document, baseProps);
                     detailElem.Document.InsertExclusively(isoElem, view.ViewMap);
@@ -211,7 +199,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 // add grid
                 if (psiNetElemsList.Count < 1)
                 {
-                    PsiNetProperties baseProps = (PsiNetProperties)(Brivelin.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiNetElement), 0, typeof(PsiNetProperties)));
+                    PsiNetProperties baseProps = (PsiNetProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiNetElement), 0, typeof(PsiNetProperties)));
                     if (baseProps == null) baseProps = new PsiNetProperties(typeof(PsiNetElement), 0);
                     PsiNetElement netElem = new PsiNetElement(detailElem.Document, baseProps);
                     detailElem.Document.InsertExclusively(netElem, view.ViewMap);
@@ -225,7 +213,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 // add color element
                 if (heatFlowColorElemsList.Count < 1)
                 {
-                    HeatFlowColorProperties baseProps = (HeatFlowColorProperties)(Brivelin.CyCore.Application.BaseProps.FindBaseProperties(typeof(HeatFlowColorElement), 0, typeof(HeatFlowColorProperties)));
+                    HeatFlowColorProperties baseProps = (HeatFlowColorProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(HeatFlowColorElement), 0, typeof(HeatFlowColorProperties)));
                     if (baseProps == null) baseProps = new HeatFlowColorProperties(typeof(HeatFlowColorElement), 0);
                     HeatFlowColorElement colorElem = new HeatFlowColorElement(detailElem.Document, baseProps);
                     detailElem.Document.InsertExclusively(colorElem, view.ViewMap);
@@ -238,7 +226,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     // The stored defaults are looked up under PsiIsoElement, not
                     // HeatFlowIsoElement, while the fallback properties are built for
                     // HeatFlowIsoElement.
-                    HeatFlowIsoProperties baseProps = (HeatFlowIsoProperties)(Brivelin.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiIsoElement), 0, typeof(HeatFlowIsoProperties)));
+                    HeatFlowIsoProperties baseProps = (HeatFlowIsoProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiIsoElement), 0, typeof(HeatFlowIsoProperties)));
                     if (baseProps == null) baseProps = new HeatFlowIsoProperties(typeof(HeatFlowIsoElement), 0);
                     HeatFlowIsoElement isoElem = new HeatFlowIsoElement(detailElem.Document, baseProps);
                     detailElem.Document.InsertExclusively(isoElem, view.ViewMap);
@@ -247,7 +235,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
                 if (heatFlowArrowElemsList.Count < 1)
                 {
-                    HeatFlowArrowProperties baseProps = (HeatFlowArrowProperties)(Brivelin.CyCore.Application.BaseProps.FindBaseProperties(typeof(HeatFlowArrowElement), 0, typeof(HeatFlowArrowProperties)));
+                    HeatFlowArrowProperties baseProps = (HeatFlowArrowProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(HeatFlowArrowElement), 0, typeof(HeatFlowArrowProperties)));
                     if (baseProps == null) baseProps = new HeatFlowArrowProperties(typeof(HeatFlowArrowElement), 0);
                     HeatFlowArrowElement heatFlowArrowElem = new HeatFlowArrowElement(detailElem.Document, baseProps);
                     detailElem.Document.InsertExclusively(heatFlowArrowElem, view.ViewMap);
@@ -267,7 +255,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 {
                     // The redraw targets the application's active view, not the view that was
                     // passed in.
-                    PsiDetailElement.UpdateDrawing(Brivelin.CyCore.Application.ActiveView, detailElem.PsiProps);
+                    PsiDetailElement.UpdateDrawing(Torvolio.CyCore.Application.ActiveView, detailElem.PsiProps);
                 }
                 else
                 {
@@ -276,7 +264,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     detailElem.PsiProps.DrawBoundary = false;
                     detailElem.PsiProps.DrawUValueSectionElements = false;
 
-                    PsiDetailElement.UpdateDrawing(Brivelin.CyCore.Application.ActiveView, detailElem.PsiProps);
+                    PsiDetailElement.UpdateDrawing(Torvolio.CyCore.Application.ActiveView, detailElem.PsiProps);
                 }
 
                 // Success means a calculation result exists with a total base heat flow above
@@ -298,7 +286,7 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 // Every exception is only logged and the method returns false, so callers see no
                 // difference between an error and an empty result.
-                Brivelin.PrilaZo.Logging.Log(null, csStringResources.STR_PSITHERM_NAME, ex, LoggingType.Error);
+                Torvolio.PrilaZo.Logging.Log(null, csStringResources.STR_PSITHERM_NAME, ex, LoggingType.Error);
             }
 
             return false;
@@ -346,7 +334,7 @@ namespace Brivelin.PlugIns.PsiTherm
             }
             catch (Exception ex)
             {
-                Brivelin.PrilaZo.Logging.Log(null, csStringResources.STR_PSITHERM_NAME, ex, LoggingType.Error);
+                Torvolio.PrilaZo.Logging.Log(null, csStringResources.STR_PSITHERM_NAME, ex, LoggingType.Error);
             }
         }
 
@@ -376,7 +364,7 @@ namespace Brivelin.PlugIns.PsiTherm
                                         // view.
                                         props.SetViewName(view);
                                         {
-                                            var detEl = PsiDetailElement.Find((view.ViewMap.ViewFoil as Brivelin.CyCore.BGroup).BaseObjectList);
+                                            var detEl = PsiDetailElement.Find((view.ViewMap.ViewFoil as Torvolio.CyCore.BGroup).BaseObjectList);
                                             // The mesh flag is cleared before RefreshFEM, so the
                                             // refresh builds a new mesh instead of reusing the old
                                             // one; the result is then redrawn.
@@ -398,7 +386,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     {
                         if (ctrl.PsiDetailProps != null)
                         {
-                            var detElem = PsiDetailElement.Find((ctrl.TheViewRef.ViewMap.ViewFoil as Brivelin.CyCore.BGroup).BaseObjectList);
+                            var detElem = PsiDetailElement.Find((ctrl.TheViewRef.ViewMap.ViewFoil as Torvolio.CyCore.BGroup).BaseObjectList);
                             // The export format follows the mesh type: a finite-volume mesh writes
                             // the FVM heat object, any other mesh writes the FEM heat-conduction
                             // object. A missing object is created on demand.
@@ -482,7 +470,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             {
                                 var view = sender.TheViewRef;
                                 {
-                                    var psiDetailElement = PsiDetailElement.Find((view.ViewMap.ViewFoil as Brivelin.CyCore.BGroup).BaseObjectList);
+                                    var psiDetailElement = PsiDetailElement.Find((view.ViewMap.ViewFoil as Torvolio.CyCore.BGroup).BaseObjectList);
                                     if (psiDetailElement != null)
                                     {
                                         // The iso value at the point is recalculated before the
@@ -507,7 +495,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             {
                                 var view = sender.TheViewRef;
                                 {
-                                    var psiDetailElement = PsiDetailElement.Find((view.ViewMap.ViewFoil as Brivelin.CyCore.BGroup).BaseObjectList);
+                                    var psiDetailElement = PsiDetailElement.Find((view.ViewMap.ViewFoil as Torvolio.CyCore.BGroup).BaseObjectList);
                                     if (psiDetailElement != null)
                                     {
                                         // Arrow positions are rebuilt from the current results
@@ -524,7 +512,7 @@ namespace Brivelin.PlugIns.PsiTherm
             }
             catch (Exception ex)
             {
-                Brivelin.PrilaZo.Logging.Log(null, csStringResources.STR_PSITHERM_NAME, ex, LoggingType.Error);
+                Torvolio.PrilaZo.Logging.Log(null, csStringResources.STR_PSITHERM_NAME, ex, LoggingType.Error);
             }
         }
 
@@ -541,7 +529,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     if (sender.PsiDetailProps != null)
                     {
                         ProjectPlannerAdressData ppData = null;
-                        var psiDetailElement = PsiDetailElement.Find((sender.TheViewRef.ViewMap.ViewFoil as Brivelin.CyCore.BGroup).BaseObjectList);
+                        var psiDetailElement = PsiDetailElement.Find((sender.TheViewRef.ViewMap.ViewFoil as Torvolio.CyCore.BGroup).BaseObjectList);
 
                         // A report needs every calculation result, so an incomplete calculation
                         // stops here with a message.

@@ -25,9 +25,9 @@ using CyCore_PlugIn_CategoryToolsData=Torvolio.CyCore.PlugIn.CategoryToolsData;
 using CyCore_Tools_Tool=Torvolio.CyCore.Tools.Tool;
 using CyCore_Tools_ToolPolygon=Torvolio.CyCore.Tools.ToolPolygon;
 using CyCore_Tools_ToolRectangle=Torvolio.CyCore.Tools.ToolRectangle;
-using CyCore_View=Brivelin.CyCore.View;
+using CyCore_View=Torvolio.CyCore.View;
 using CyCore_ViewEventArgs=Torvolio.CyCore.ViewEventArgs;
-using CyCore_ViewMap=Brivelin.CyCore.ViewMap;
+using CyCore_ViewMap=Torvolio.CyCore.ViewMap;
 using CyCore_ViewMap2D=Torvolio.CyCore.ViewMap2D;
 using CyCore_ViewMapGeo=Torvolio.CyCore.ViewMapGeo;
 using CyCore_ViewMan=Torvolio.CyCore.ViewMan;
@@ -36,7 +36,7 @@ using CyGUI_Base_AddDialogPagesEventArgs=Torvolio.CyGUI.Base.AddDialogPagesEvent
 using CyGUI_Base_CyDialogData=Torvolio.CyGUI.Base.CyDialogData;
 using CyGUI_Base_CyDialogPage=Torvolio.CyGUI.Base.CyDialogPage;
 using CyGUI_Base_CyPageNode=Torvolio.CyGUI.Base.CyPageNode;
-using CyMath_VEC3D=Brivelin.CyMath.VEC3D;
+using CyMath_VEC3D=Torvolio.CyMath.VEC3D;
 using CyPlugIn_IPlugIn=Torvolio.CyPlugIn.IPlugIn;
 using CyPlugIn_MDIParentToolEventHandlerArgs=Torvolio.CyPlugIn.MDIParentToolEventHandlerArgs;
 using CyPlugIn_eMDIParentToolEventHandlerTyp=Torvolio.CyPlugIn.eMDIParentToolEventHandlerTyp;
@@ -628,7 +628,7 @@ namespace Brivelin.PlugIns.PsiTherm
 			{  
 				// Only copy events are examined, and every other modification passes through
 				// untouched.
-				if (e.Description == CyCore.BaseObjectEventDescription.IsBeingCopied)
+				if (e.Description == Torvolio.CyCore.BaseObjectEventDescription.IsBeingCopied)
 				{
 					// Module symbols are excluded before the symbol check, so copying them never
 					// brings up the message.
@@ -676,7 +676,7 @@ namespace Brivelin.PlugIns.PsiTherm
 			{
                 string helpFile = Resources.Strings.strManualShortFilename;
 				// Help opens at the table of contents, with the main MDI form as its parent.
-				Help.ShowHelp(CyCore.Application.MDIForm, helpFile, HelpNavigator.TableOfContents);
+				Help.ShowHelp(Torvolio.CyCore.Application.MDIForm, helpFile, HelpNavigator.TableOfContents);
 			}
 			catch
 			{

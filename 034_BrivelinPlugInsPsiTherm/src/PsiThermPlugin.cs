@@ -12,10 +12,8 @@ using System.Threading;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Licensing;
-using Brivelin.CyCore.ResourceFiles;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyCore.PlugIn;
-using Brivelin.CyCore.Undo;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.V2D;
 
@@ -27,9 +25,7 @@ using Torvolio.CyGUI.Base;
 
 using Torvolio.CyPlugIn;
 
-using Brivelin.CyAEC.Physics;
 using Torvolio.CaltaRa.Materials;
-using Brivelin.CyAEC.Symbols;
 
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Steel2Database;
@@ -198,7 +194,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     string sCategName = dlgPage.Data.GetCategoryName(CyConfigCategoryType.User);
                     // The second indexer argument is passed as true; the category is looked up by
                     // the name from the page data.
-                    cyDlgDefArgs.ConfigCategory = CyUtil.GlobalConfig.Categories[sCategName, true];
+                    cyDlgDefArgs.ConfigCategory = Torvolio.PrilaZo.GlobalConfig.Categories[sCategName, true];
                     // The defaults are written to the user configuration category first, and then
                     // the values are copied into the application-wide properties, so new details
                     // start with the same values.
@@ -547,18 +543,18 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             try
             {
-                Brivelin.CyCore.Settings.ToolBarSettings.StandardBar.grid = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.StandardBar.snap = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.StandardBar.showLineWidth = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.StandardBar.showGuides = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.WindowsBar.tabbedMDI = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.WindowsBar.mdiLayoutCascade = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.WindowsBar.mdiLayoutHorizontalTile = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.WindowsBar.mdiLayoutVerticalTile = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.ModificationBar.deleteWizard = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.ModificationBar.selectWizard = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.ModificationBar.setting = eToolBarSetting.invisible;
-                Brivelin.CyCore.Settings.ToolBarSettings.MainMenu.OutputMenu.ReportsMenu.lists = eToolBarSetting.invisible; // Standardausgabefenster nicht beim Start des Produktes anzeigen...
+                Torvolio.CyCore.Settings.ToolBarSettings.StandardBar.grid = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.StandardBar.snap = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.StandardBar.showLineWidth = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.StandardBar.showGuides = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.WindowsBar.tabbedMDI = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.WindowsBar.mdiLayoutCascade = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.WindowsBar.mdiLayoutHorizontalTile = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.WindowsBar.mdiLayoutVerticalTile = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.ModificationBar.deleteWizard = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.ModificationBar.selectWizard = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.ModificationBar.setting = eToolBarSetting.invisible;
+                Torvolio.CyCore.Settings.ToolBarSettings.MainMenu.OutputMenu.ReportsMenu.lists = eToolBarSetting.invisible; // Standardausgabefenster nicht beim Start des Produktes anzeigen...
             }
             catch (Exception ex)
             {

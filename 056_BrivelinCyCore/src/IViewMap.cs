@@ -40,6 +40,8 @@ namespace Torvolio.CyCore
 
 		Image GetImage(int width, int height);
 
+		void Print();
+
 		void OnSizeChanged(object sender, System.EventArgs e);
 	}
 }

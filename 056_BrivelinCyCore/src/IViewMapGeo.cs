@@ -69,8 +69,6 @@ namespace Torvolio.CyCore
 
 		void PanStepY(int panStep, bool immediateUpdate);
 
-		void Print();
-
 		void ShowDragPoints(BaseObject obj);
 
 		void HideDragPoints(BaseObject obj);

@@ -7,8 +7,8 @@ using Torvolio.PrilaZo;
 namespace Torvolio.CyMath
 {
   /// <summary>
-  /// Affine 3x4 transformation matrix (rotation/scale part and translation column),
-  /// m[row, column], applied to column vectors (p' = M p).
+  /// Affine 4x3 transformation matrix, m[row, column], applied to row vectors (p' = p M): rows
+  /// 0..2 are the images of the axes (rotation/scale part), row 3 holds the translation.
   /// A * B is the transformation that applies A first and B after it.
   /// </summary>
   [Serializable]
@@ -16,7 +16,7 @@ namespace Torvolio.CyMath
   {
     #region FIELDS
 
-    readonly double[,] m = new double[3, 4];
+    readonly double[,] m = new double[4, 3];
 
     #endregion // FIELDS
 
@@ -40,20 +40,20 @@ namespace Torvolio.CyMath
     /// </summary>
     public Matrix34(Matrix4 matrix)
     {
-      for (int r = 0; r < 3; r++)
-        for (int c = 0; c < 4; c++)
+      for (int r = 0; r < 4; r++)
+        for (int c = 0; c < 3; c++)
           m[r, c] = matrix[r, c];
     }
 
     /// <summary>
-    /// Frame with the given axes (columns) and origin.
+    /// Frame with the given axes (rows) and origin.
     /// </summary>
     public Matrix34(Vector3 xAxis, Vector3 yAxis, Vector3 zAxis, Vector3 origin)
     {
-      SetColumn(0, xAxis);
-      SetColumn(1, yAxis);
-      SetColumn(2, zAxis);
-      SetColumn(3, origin);
+      SetRow(0, xAxis);
+      SetRow(1, yAxis);
+      SetRow(2, zAxis);
+      SetRow(3, origin);
     }
 
     /// <summary>
@@ -84,13 +84,13 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Value at the index of the column by column order: 0..2 x axis, 3..5 y axis, 6..8 z axis,
+    /// Value at the index of the row by row order: 0..2 x axis, 3..5 y axis, 6..8 z axis,
     /// 9..11 origin.
     /// </summary>
     public double this[int index]
     {
-      get { return m[index % 3, index / 3]; }
-      set { m[index % 3, index / 3] = value; }
+      get { return m[index / 3, index % 3]; }
+      set { m[index / 3, index % 3] = value; }
     }
 
     /// <summary>
@@ -106,13 +106,13 @@ namespace Torvolio.CyMath
     /// </summary>
     public Vector3 Origin
     {
-      get { return GetColumn(3); }
-      set { SetColumn(3, value); }
+      get { return GetRow(3); }
+      set { SetRow(3, value); }
     }
 
-    public Vector3 XAxis { get { return GetColumn(0); } }
-    public Vector3 YAxis { get { return GetColumn(1); } }
-    public Vector3 ZAxis { get { return GetColumn(2); } }
+    public Vector3 XAxis { get { return GetRow(0); } }
+    public Vector3 YAxis { get { return GetRow(1); } }
+    public Vector3 ZAxis { get { return GetRow(2); } }
 
 
     public bool IsIdentity
@@ -124,16 +124,16 @@ namespace Torvolio.CyMath
 
     #region METHODS
 
-    Vector3 GetColumn(int c)
+    Vector3 GetRow(int r)
     {
-      return new Vector3(m[0, c], m[1, c], m[2, c]);
+      return new Vector3(m[r, 0], m[r, 1], m[r, 2]);
     }
 
-    void SetColumn(int c, Vector3 v)
+    void SetRow(int r, Vector3 v)
     {
-      m[0, c] = v.x;
-      m[1, c] = v.y;
-      m[2, c] = v.z;
+      m[r, 0] = v.x;
+      m[r, 1] = v.y;
+      m[r, 2] = v.z;
     }
 
     public virtual object Clone()
@@ -171,9 +171,9 @@ namespace Torvolio.CyMath
     public Vector3 MultPoint(double x, double y, double z)
     {
       return new Vector3(
-        m[0, 0] * x + m[0, 1] * y + m[0, 2] * z + m[0, 3],
-        m[1, 0] * x + m[1, 1] * y + m[1, 2] * z + m[1, 3],
-        m[2, 0] * x + m[2, 1] * y + m[2, 2] * z + m[2, 3]);
+        x * m[0, 0] + y * m[1, 0] + z * m[2, 0] + m[3, 0],
+        x * m[0, 1] + y * m[1, 1] + z * m[2, 1] + m[3, 1],
+        x * m[0, 2] + y * m[1, 2] + z * m[2, 2] + m[3, 2]);
     }
 
     /// <summary>
@@ -182,9 +182,9 @@ namespace Torvolio.CyMath
     public Vector3 MultVector(Vector3 v)
     {
       return new Vector3(
-        m[0, 0] * v.x + m[0, 1] * v.y + m[0, 2] * v.z,
-        m[1, 0] * v.x + m[1, 1] * v.y + m[1, 2] * v.z,
-        m[2, 0] * v.x + m[2, 1] * v.y + m[2, 2] * v.z);
+        v.x * m[0, 0] + v.y * m[1, 0] + v.z * m[2, 0],
+        v.x * m[0, 1] + v.y * m[1, 1] + v.z * m[2, 1],
+        v.x * m[0, 2] + v.y * m[1, 2] + v.z * m[2, 2]);
     }
 
     /// <summary>
@@ -200,9 +200,9 @@ namespace Torvolio.CyMath
     /// </summary>
     public void Translate(double dx, double dy, double dz)
     {
-      m[0, 3] += dx;
-      m[1, 3] += dy;
-      m[2, 3] += dz;
+      m[3, 0] += dx;
+      m[3, 1] += dy;
+      m[3, 2] += dz;
     }
 
     public void Translate(Vector3 translation)
@@ -256,8 +256,8 @@ namespace Torvolio.CyMath
     public override string ToString()
     {
       StringBuilder sb = new StringBuilder();
-      for (int r = 0; r < 3; r++)
-        sb.AppendFormat(CultureInfo.InvariantCulture, "[{0} {1} {2} {3}]", m[r, 0], m[r, 1], m[r, 2], m[r, 3]);
+      for (int r = 0; r < 4; r++)
+        sb.AppendFormat(CultureInfo.InvariantCulture, "[{0} {1} {2}]", m[r, 0], m[r, 1], m[r, 2]);
       return sb.ToString();
     }
 
@@ -268,9 +268,9 @@ namespace Torvolio.CyMath
     public static Matrix34 Translation(double dx, double dy, double dz)
     {
       Matrix34 r = new Matrix34();
-      r.m[0, 3] = dx;
-      r.m[1, 3] = dy;
-      r.m[2, 3] = dz;
+      r.m[3, 0] = dx;
+      r.m[3, 1] = dy;
+      r.m[3, 2] = dz;
       return r;
     }
 

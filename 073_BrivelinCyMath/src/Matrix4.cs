@@ -7,9 +7,9 @@ using Torvolio.PrilaZo;
 namespace Torvolio.CyMath
 {
   /// <summary>
-  /// 4x4 transformation matrix applied to column vectors (p' = M p). this[row, column]; the
-  /// values are kept column by column (OpenGL order), which AsArray hands out.
-  /// A * B is the transformation that applies A first and B after it.
+  /// 4x4 transformation matrix applied to row vectors (p' = p M): rows 0..2 are the images of
+  /// the axes, row 3 holds the translation. this[row, column]; the values are kept row by row,
+  /// which AsArray hands out (the order OpenGL takes). A * B applies A first and B after it.
   /// </summary>
   [Serializable]
   public class Matrix4 : ICloneable, ICopyable<Matrix4>
@@ -36,18 +36,18 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Affine 3x4 matrix with the row (0, 0, 0, 1) added.
+    /// Affine 4x3 matrix with the column (0, 0, 0, 1) added.
     /// </summary>
     public Matrix4(Matrix34 matrix)
     {
-      for (int r = 0; r < 3; r++)
-        for (int c = 0; c < 4; c++)
+      for (int r = 0; r < 4; r++)
+        for (int c = 0; c < 3; c++)
           this[r, c] = matrix[r, c];
       this[3, 3] = 1.0;
     }
 
     /// <summary>
-    /// Matrix of 16 values given column by column (OpenGL order).
+    /// Matrix of 16 values given row by row (OpenGL order).
     /// </summary>
     public Matrix4(double[] values)
     {
@@ -55,14 +55,14 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Frame with the given axes (columns) and origin.
+    /// Frame with the given axes (rows) and origin.
     /// </summary>
     public Matrix4(Vector3 xAxis, Vector3 yAxis, Vector3 zAxis, Vector3 origin)
     {
-      SetColumn(0, xAxis);
-      SetColumn(1, yAxis);
-      SetColumn(2, zAxis);
-      SetColumn(3, origin);
+      SetRow(0, xAxis);
+      SetRow(1, yAxis);
+      SetRow(2, zAxis);
+      SetRow(3, origin);
       this[3, 3] = 1.0;
     }
 
@@ -72,12 +72,12 @@ namespace Torvolio.CyMath
 
     public double this[int row, int column]
     {
-      get { return a[column * 4 + row]; }
-      set { a[column * 4 + row] = value; }
+      get { return a[row * 4 + column]; }
+      set { a[row * 4 + column] = value; }
     }
 
     /// <summary>
-    /// Value at position index of AsArray (column by column).
+    /// Value at position index of AsArray (row by row).
     /// </summary>
     public double this[int index]
     {
@@ -86,7 +86,7 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// The live values, column by column (OpenGL order); writing into the array changes the
+    /// The live values, row by row (OpenGL order); writing into the array changes the
     /// matrix.
     /// </summary>
     public double[] AsArray
@@ -107,18 +107,13 @@ namespace Torvolio.CyMath
     /// </summary>
     public Vector3 Origin
     {
-      get { return new Vector3(this[0, 3], this[1, 3], this[2, 3]); }
-      set
-      {
-        this[0, 3] = value.x;
-        this[1, 3] = value.y;
-        this[2, 3] = value.z;
-      }
+      get { return GetRow(3); }
+      set { SetRow(3, value); }
     }
 
-    public Vector3 XAxis { get { return GetColumn(0); } }
-    public Vector3 YAxis { get { return GetColumn(1); } }
-    public Vector3 ZAxis { get { return GetColumn(2); } }
+    public Vector3 XAxis { get { return GetRow(0); } }
+    public Vector3 YAxis { get { return GetRow(1); } }
+    public Vector3 ZAxis { get { return GetRow(2); } }
 
 
     public bool IsIdentity
@@ -171,16 +166,16 @@ namespace Torvolio.CyMath
 
     #region METHODS
 
-    Vector3 GetColumn(int c)
+    Vector3 GetRow(int r)
     {
-      return new Vector3(this[0, c], this[1, c], this[2, c]);
+      return new Vector3(this[r, 0], this[r, 1], this[r, 2]);
     }
 
-    void SetColumn(int c, Vector3 v)
+    void SetRow(int r, Vector3 v)
     {
-      this[0, c] = v.x;
-      this[1, c] = v.y;
-      this[2, c] = v.z;
+      this[r, 0] = v.x;
+      this[r, 1] = v.y;
+      this[r, 2] = v.z;
     }
 
     double[,] ToArray2D()
@@ -245,9 +240,9 @@ namespace Torvolio.CyMath
     public Vector3 MultVector(Vector3 v)
     {
       return new Vector3(
-        this[0, 0] * v.x + this[0, 1] * v.y + this[0, 2] * v.z,
-        this[1, 0] * v.x + this[1, 1] * v.y + this[1, 2] * v.z,
-        this[2, 0] * v.x + this[2, 1] * v.y + this[2, 2] * v.z);
+        v.x * this[0, 0] + v.y * this[1, 0] + v.z * this[2, 0],
+        v.x * this[0, 1] + v.y * this[1, 1] + v.z * this[2, 1],
+        v.x * this[0, 2] + v.y * this[1, 2] + v.z * this[2, 2]);
     }
 
     /// <summary>
@@ -257,9 +252,9 @@ namespace Torvolio.CyMath
     {
       Matrix4 inv = Invert(this);
       Vector3 r = new Vector3(
-        inv[0, 0] * n.x + inv[1, 0] * n.y + inv[2, 0] * n.z,
-        inv[0, 1] * n.x + inv[1, 1] * n.y + inv[2, 1] * n.z,
-        inv[0, 2] * n.x + inv[1, 2] * n.y + inv[2, 2] * n.z);
+        inv[0, 0] * n.x + inv[0, 1] * n.y + inv[0, 2] * n.z,
+        inv[1, 0] * n.x + inv[1, 1] * n.y + inv[1, 2] * n.z,
+        inv[2, 0] * n.x + inv[2, 1] * n.y + inv[2, 2] * n.z);
       r.Normalize();
       return r;
     }
@@ -269,9 +264,9 @@ namespace Torvolio.CyMath
     /// </summary>
     public void Translate(double dx, double dy, double dz)
     {
-      this[0, 3] += dx * this[3, 3];
-      this[1, 3] += dy * this[3, 3];
-      this[2, 3] += dz * this[3, 3];
+      this[3, 0] += dx * this[3, 3];
+      this[3, 1] += dy * this[3, 3];
+      this[3, 2] += dz * this[3, 3];
     }
 
     public void Translate(Vector3 translation)
@@ -415,7 +410,7 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Frame with the given origin and axes (as columns).
+    /// Frame with the given origin and axes (as rows).
     /// </summary>
     public void SetCoordinateSystem(Vector3 origin, Vector3 xAxis, Vector3 yAxis, Vector3 zAxis)
     {
@@ -423,7 +418,7 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// The affine 3x4 part.
+    /// The affine 4x3 part.
     /// </summary>
     public Matrix34 GetMatrix34()
     {
@@ -450,9 +445,9 @@ namespace Torvolio.CyMath
     public static Matrix4 Translation(double dx, double dy, double dz)
     {
       Matrix4 r = new Matrix4();
-      r[0, 3] = dx;
-      r[1, 3] = dy;
-      r[2, 3] = dz;
+      r[3, 0] = dx;
+      r[3, 1] = dy;
+      r[3, 2] = dz;
       return r;
     }
 
@@ -491,7 +486,9 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Rotation around the x axis given by the cosine and sine of its angle.
+    /// Rotation around the x axis given by the cosine and sine of its angle. Like all rotations
+    /// here it turns clockwise looking down the axis: RotationZ maps x onto (cos, -sin, 0),
+    /// RotationY(0, -1) maps z onto +x.
     /// </summary>
     public static Matrix4 RotationX(double cos, double sin)
     {
@@ -518,7 +515,7 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Rotation by angle around the axis through zero (right hand rule).
+    /// Rotation by angle around the axis through zero (clockwise looking down the axis).
     /// </summary>
     public static Matrix4 Rotation(Vector3 axis, double angle)
     {
@@ -556,9 +553,9 @@ namespace Torvolio.CyMath
       r[0, 0] = 1.0 - 2.0 * n.x * n.x; r[0, 1] = -2.0 * n.x * n.y; r[0, 2] = -2.0 * n.x * n.z;
       r[1, 0] = -2.0 * n.y * n.x; r[1, 1] = 1.0 - 2.0 * n.y * n.y; r[1, 2] = -2.0 * n.y * n.z;
       r[2, 0] = -2.0 * n.z * n.x; r[2, 1] = -2.0 * n.z * n.y; r[2, 2] = 1.0 - 2.0 * n.z * n.z;
-      r[0, 3] = 2.0 * d * n.x;
-      r[1, 3] = 2.0 * d * n.y;
-      r[2, 3] = 2.0 * d * n.z;
+      r[3, 0] = 2.0 * d * n.x;
+      r[3, 1] = 2.0 * d * n.y;
+      r[3, 2] = 2.0 * d * n.z;
       return r;
     }
 
@@ -632,11 +629,11 @@ namespace Torvolio.CyMath
     /// </summary>
     public static void Decompose(Matrix4 matrix, Vector3 scale, Vector3 translation, Vector3 rotation, Vector3 shear)
     {
-      Vector3 c0 = matrix.GetColumn(0);
-      Vector3 c1 = matrix.GetColumn(1);
-      Vector3 c2 = matrix.GetColumn(2);
+      Vector3 c0 = matrix.GetRow(0);
+      Vector3 c1 = matrix.GetRow(1);
+      Vector3 c2 = matrix.GetRow(2);
 
-      // Gram-Schmidt: scale and shear out of the columns.
+      // Gram-Schmidt: scale and shear out of the rows (the axes).
       double sx = c0.Length;
       if (sx > 0.0) c0 = c0 / sx;
       double shXY = c0.DotProduct(c1);
@@ -660,22 +657,22 @@ namespace Torvolio.CyMath
       if (scale != null)
         scale.Set(sx, sy, sz);
       if (translation != null)
-        translation.Set(matrix[0, 3], matrix[1, 3], matrix[2, 3]);
+        translation.Set(matrix[3, 0], matrix[3, 1], matrix[3, 2]);
       if (shear != null)
         shear.Set(shXY, shXZ, shYZ);
       if (rotation != null)
       {
-        // R = Rz * Ry * Rx (column convention).
-        double ry = Math.Asin(Math.Max(-1.0, Math.Min(1.0, -c0.z)));
+        // R = RotationX(rx) * RotationY(ry) * RotationZ(rz), rows c0, c1, c2.
+        double ry = Math.Asin(Math.Max(-1.0, Math.Min(1.0, c0.z)));
         double rx, rz;
         if (Math.Abs(Math.Cos(ry)) > 1E-09)
         {
-          rx = Math.Atan2(c1.z, c2.z);
-          rz = Math.Atan2(c0.y, c0.x);
+          rx = Math.Atan2(-c1.z, c2.z);
+          rz = Math.Atan2(-c0.y, c0.x);
         }
         else
         {
-          rx = Math.Atan2(-c2.y, c1.y);
+          rx = Math.Atan2(c2.y, c1.y);
           rz = 0.0;
         }
         rotation.Set(rx, ry, rz);
@@ -697,7 +694,7 @@ namespace Torvolio.CyMath
         {
           double s = 0.0;
           for (int k = 0; k < 4; k++)
-            s += b[i, k] * a[k, j];
+            s += a[i, k] * b[k, j];
           r[i, j] = s;
         }
       return r;

@@ -280,8 +280,8 @@ namespace Torvolio.CyMath
     /// </summary>
     public void Transform(Matrix4 matrix)
     {
-      double nx = matrix[0, 0] * x + matrix[0, 1] * y + matrix[0, 3];
-      double ny = matrix[1, 0] * x + matrix[1, 1] * y + matrix[1, 3];
+      double nx = x * matrix[0, 0] + y * matrix[1, 0] + matrix[3, 0];
+      double ny = x * matrix[0, 1] + y * matrix[1, 1] + matrix[3, 1];
       this.x = nx;
       this.y = ny;
     }
@@ -291,8 +291,8 @@ namespace Torvolio.CyMath
     /// </summary>
     public void Transform(Matrix34 matrix)
     {
-      double nx = matrix[0, 0] * x + matrix[0, 1] * y + matrix[0, 3];
-      double ny = matrix[1, 0] * x + matrix[1, 1] * y + matrix[1, 3];
+      double nx = x * matrix[0, 0] + y * matrix[1, 0] + matrix[3, 0];
+      double ny = x * matrix[0, 1] + y * matrix[1, 1] + matrix[3, 1];
       this.x = nx;
       this.y = ny;
     }

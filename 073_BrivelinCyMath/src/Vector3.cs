@@ -267,7 +267,9 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Rotates around the axis through center (axis need not be unit length).
+    /// Rotates around the axis through center (axis need not be unit length), in the sense of
+    /// Matrix4.Rotation: clockwise looking down the axis (RotationZ(angle) maps x onto
+    /// (cos, -sin)).
     /// </summary>
     public void Rotate(Vector3 center, Vector3 axis, double angle)
     {
@@ -284,9 +286,9 @@ namespace Torvolio.CyMath
       double py = y - center.y;
       double pz = z - center.z;
       double dot = k.x * px + k.y * py + k.z * pz;
-      double cx = k.y * pz - k.z * py;
-      double cy = k.z * px - k.x * pz;
-      double cz = k.x * py - k.y * px;
+      double cx = k.z * py - k.y * pz;
+      double cy = k.x * pz - k.z * px;
+      double cz = k.y * px - k.x * py;
       x = center.x + px * cosA + cx * sinA + k.x * dot * (1.0 - cosA);
       y = center.y + py * cosA + cy * sinA + k.y * dot * (1.0 - cosA);
       z = center.z + pz * cosA + cz * sinA + k.z * dot * (1.0 - cosA);
@@ -297,10 +299,10 @@ namespace Torvolio.CyMath
     /// </summary>
     public void Transform(Matrix4 m)
     {
-      double nx = m[0, 0] * x + m[0, 1] * y + m[0, 2] * z + m[0, 3];
-      double ny = m[1, 0] * x + m[1, 1] * y + m[1, 2] * z + m[1, 3];
-      double nz = m[2, 0] * x + m[2, 1] * y + m[2, 2] * z + m[2, 3];
-      double w = m[3, 0] * x + m[3, 1] * y + m[3, 2] * z + m[3, 3];
+      double nx = x * m[0, 0] + y * m[1, 0] + z * m[2, 0] + m[3, 0];
+      double ny = x * m[0, 1] + y * m[1, 1] + z * m[2, 1] + m[3, 1];
+      double nz = x * m[0, 2] + y * m[1, 2] + z * m[2, 2] + m[3, 2];
+      double w = x * m[0, 3] + y * m[1, 3] + z * m[2, 3] + m[3, 3];
       if (w != 1.0 && w != 0.0)
       {
         nx /= w;
@@ -317,9 +319,9 @@ namespace Torvolio.CyMath
     /// </summary>
     public void Transform(Matrix34 m)
     {
-      double nx = m[0, 0] * x + m[0, 1] * y + m[0, 2] * z + m[0, 3];
-      double ny = m[1, 0] * x + m[1, 1] * y + m[1, 2] * z + m[1, 3];
-      double nz = m[2, 0] * x + m[2, 1] * y + m[2, 2] * z + m[2, 3];
+      double nx = x * m[0, 0] + y * m[1, 0] + z * m[2, 0] + m[3, 0];
+      double ny = x * m[0, 1] + y * m[1, 1] + z * m[2, 1] + m[3, 1];
+      double nz = x * m[0, 2] + y * m[1, 2] + z * m[2, 2] + m[3, 2];
       x = nx;
       y = ny;
       z = nz;
@@ -330,9 +332,9 @@ namespace Torvolio.CyMath
     /// </summary>
     public void TransformVector(Matrix4 m)
     {
-      double nx = m[0, 0] * x + m[0, 1] * y + m[0, 2] * z;
-      double ny = m[1, 0] * x + m[1, 1] * y + m[1, 2] * z;
-      double nz = m[2, 0] * x + m[2, 1] * y + m[2, 2] * z;
+      double nx = x * m[0, 0] + y * m[1, 0] + z * m[2, 0];
+      double ny = x * m[0, 1] + y * m[1, 1] + z * m[2, 1];
+      double nz = x * m[0, 2] + y * m[1, 2] + z * m[2, 2];
       x = nx;
       y = ny;
       z = nz;
@@ -413,9 +415,9 @@ namespace Torvolio.CyMath
     /// </summary>
     public void TransformNormal(Matrix4 inverseMatrix)
     {
-      double nx = inverseMatrix[0, 0] * x + inverseMatrix[1, 0] * y + inverseMatrix[2, 0] * z;
-      double ny = inverseMatrix[0, 1] * x + inverseMatrix[1, 1] * y + inverseMatrix[2, 1] * z;
-      double nz = inverseMatrix[0, 2] * x + inverseMatrix[1, 2] * y + inverseMatrix[2, 2] * z;
+      double nx = inverseMatrix[0, 0] * x + inverseMatrix[0, 1] * y + inverseMatrix[0, 2] * z;
+      double ny = inverseMatrix[1, 0] * x + inverseMatrix[1, 1] * y + inverseMatrix[1, 2] * z;
+      double nz = inverseMatrix[2, 0] * x + inverseMatrix[2, 1] * y + inverseMatrix[2, 2] * z;
       x = nx;
       y = ny;
       z = nz;

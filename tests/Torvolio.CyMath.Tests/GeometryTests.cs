@@ -166,11 +166,24 @@ namespace Torvolio.CyMath.Tests
       Vector3 p = (Matrix34.Scaling(2, 2, 2) * Matrix34.Translation(1, 0, 0)).MultPoint(new Vector3(1, 1, 1));
       Assert.True(p.NearEqual(new Vector3(3, 2, 2)));
 
-      Matrix4 r = Matrix4.RotationZ(Math.PI / 2) * Matrix4.Translation(0, 0, 1);
-      Assert.True(r.MultPoint(new Vector3(1, 0, 0)).NearEqual(new Vector3(0, 1, 1)));
-
       Matrix34 toLocal = Matrix34.FromTwoPointsInvers(new Vector3(1, 1, 0), new Vector3(1, 4, 0));
       Assert.True(toLocal.MultPoint(new Vector3(1, 4, 0)).NearEqual(new Vector3(3, 0, 0)));
+    }
+
+    [Fact]
+    public void MatricesMapRowVectorsWithTheTranslationInRowThree()
+    {
+      // p' = p M: RotationY(0, -1) turns z onto +x (Solid's sweeps), the translation follows.
+      Matrix4 m = Matrix4.RotationY(0.0, -1.0) * Matrix4.Translation(1, 2, 3);
+      Assert.True(m.MultPoint(new Vector3(0, 0, 2)).NearEqual(new Vector3(3, 2, 3)));
+      Assert.Equal(new double[] { 1, 2, 3 }, new[] { m[3, 0], m[3, 1], m[3, 2] });
+      Assert.Equal(new double[] { 1, 2, 3 }, new[] { m.AsArray[12], m.AsArray[13], m.AsArray[14] });
+
+      // An edge from (1, 1) at its angle onto +x, read the way the roof callers read it.
+      Matrix34 toEdge = Matrix34.Translation(-1, -1, 0) * Matrix34.RotationZ(Math.Atan2(3, 0));
+      Assert.Equal(3.0, 1 * toEdge[0, 0] + 4 * toEdge[1, 0] + toEdge[3, 0], 9);
+      Assert.Equal(0.0, 1 * toEdge[0, 1] + 4 * toEdge[1, 1] + toEdge[3, 1], 9);
+      Assert.True(new Matrix4(toEdge).Inverse().MultPoint(new Vector3(3, 0, 0)).NearEqual(new Vector3(1, 4, 0)));
     }
 
     [Fact]
@@ -182,8 +195,8 @@ namespace Torvolio.CyMath.Tests
       t.Scale(2, 2, 2);
       t.RotateZ(Math.PI / 2);
       t.Move(new Vector3(1, 0, 0));
-      Assert.True(t.Matrix.MultPoint(new Vector3(1, 0, 0)).NearEqual(new Vector3(1, 2, 0)));
-      Assert.True(t.InverseMatrix.MultPoint(new Vector3(1, 2, 0)).NearEqual(new Vector3(1, 0, 0)));
+      Assert.True(t.Matrix.MultPoint(new Vector3(1, 0, 0)).NearEqual(new Vector3(1, -2, 0)));
+      Assert.True(t.InverseMatrix.MultPoint(new Vector3(1, -2, 0)).NearEqual(new Vector3(1, 0, 0)));
 
       t.ResetRotation();
       Assert.True(t.Matrix.MultPoint(new Vector3(1, 0, 0)).NearEqual(new Vector3(3, 0, 0)));
@@ -226,9 +239,9 @@ namespace Torvolio.CyMath.Tests
     public void DifferenceOfVerticalPolygonsStaysInTheirPlane()
     {
       Poly3 wall = new Poly3(Square(true), 0.0);
-      wall.Transform(Matrix4.RotationX(Math.PI / 2) * Matrix4.Translation(0, 3, 0));
+      wall.Transform(Matrix4.RotationX(-Math.PI / 2) * Matrix4.Translation(0, 3, 0));
       Poly3 hole = new Poly3(Poly2.CreateShapeRectangular(0.5, 0.5, 1.5, 1.5), 0.0);
-      hole.Transform(Matrix4.RotationX(Math.PI / 2) * Matrix4.Translation(0, 3, 0));
+      hole.Transform(Matrix4.RotationX(-Math.PI / 2) * Matrix4.Translation(0, 3, 0));
 
       Assert.True(wall.IsPointInside(new Vector3(0.2, 3, 1.8)));
       Assert.False(wall.IsPointInside(new Vector3(2.5, 3, 1)));

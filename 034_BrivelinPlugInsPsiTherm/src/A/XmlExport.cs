@@ -583,7 +583,7 @@ namespace A
         /// Writes one row per boundary item under a list element with the given name. An empty
         /// collection gives an empty list element.
         /// </summary>
-        private void WriteBoundaryList(XmlNode parent, string name, Brivelin.PrilaZo.Collections.BaseList<BoundaryItem> boundaryItems)
+        private void WriteBoundaryList(XmlNode parent, string name, Torvolio.PrilaZo.Collections.BaseList<BoundaryItem> boundaryItems)
         {
             XmlNode list = xmlDoc.CreateElement(name);
             foreach (BoundaryItem boundaryItem in boundaryItems)

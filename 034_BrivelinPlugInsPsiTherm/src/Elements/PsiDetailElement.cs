@@ -356,7 +356,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				superElementPoly.ParentObj = this;
 				superElementPoly.ParentObj.AddReferenceToSuperelement(superElementPoly);
 				lastCreatedObject = superElementPoly;
-				Document.InsertExclusively(superElementPoly, ParentView.ViewMap, Brivelin.CyCore.Document.UndoMode.None);
+				Document.InsertExclusively(superElementPoly, ParentView.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
 				return true;
 			}
 			catch
@@ -415,7 +415,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				BoundaryElement boundaryElement = new BoundaryElement(Document, viewSpecific, polygon, fillProps, boundProps);
 				boundaryElement.ParentObj = this;
 				boundaryElement.ParentObj.AddReferenceToSuperelement(boundaryElement);
-				Document.InsertExclusively(boundaryElement, ParentView.ViewMap, Brivelin.CyCore.Document.UndoMode.None);
+				Document.InsertExclusively(boundaryElement, ParentView.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
 				return true;
 			}
 			catch
@@ -446,7 +446,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				// Numbered one past the sections already present; the rebuild renumbers them all
 				// later.
 				uValueSectionElement.UValProps.SetLettering2(uValueSectionList.Count + 1);
-				Document.InsertExclusively(uValueSectionElement, ParentView.ViewMap, Brivelin.CyCore.Document.UndoMode.None);
+				Document.InsertExclusively(uValueSectionElement, ParentView.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
 				bool calculated = uValueSectionElement.Calc(uValueSectionElement.UValProps);
 				return true;
 			}
@@ -478,7 +478,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				lastCreatedObject = uValueSectionElement;
 				BaseObjectCollList uValueSectionList = GetUValueSectionList();
 				uValueSectionElement.UValProps.SetLettering2(uValueSectionList.Count + 1);
-				Document.InsertExclusively(uValueSectionElement, ParentView.ViewMap, Brivelin.CyCore.Document.UndoMode.None);
+				Document.InsertExclusively(uValueSectionElement, ParentView.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
 				uValueSectionElement.Calc(uValueSectionElement.UValProps);
 				return true;
 			}
@@ -509,7 +509,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				}
 				PsiPrintBoxElement psiPrintBoxElement = new PsiPrintBoxElement(Document, true, topLeft, bottomLeft, bottomRight, topRight, fillProps);
 				lastCreatedObject = psiPrintBoxElement;
-				Document.InsertExclusively(psiPrintBoxElement, ParentView.ViewMap, Brivelin.CyCore.Document.UndoMode.None);
+				Document.InsertExclusively(psiPrintBoxElement, ParentView.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
 				return true;
 			}
 			catch

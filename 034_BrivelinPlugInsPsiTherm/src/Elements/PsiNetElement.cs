@@ -135,7 +135,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // An undo entry is recorded, and the element is then removed from and re-inserted
                 // into the view manager, so the views get rebuilt.
-                bool bOk = this.Document.DocUndoManager.AddOneEntry(Brivelin.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
+                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
             }
 
             //infos zum ElementCollectionElement neu aufbauen
@@ -154,7 +154,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             // create undo info on the object itself
             if (createUndoEntry)
             {
-                bool bOk = this.Document.DocUndoManager.AddOneEntry(Brivelin.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
+                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
             }
 
             //infos zum ElementCollectionElement neu aufbauen
@@ -301,7 +301,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             IList dlgDataList = AddDialogPages(args);
 
             // defines that all controls in the dialog obtain changed events and will result in the OnDataChanged event call to the pages
-            args.PageDialog.DataEventHandling = Brivelin.CyGUI.Base.PageEventHandlingType.MoveAndModify;
+            args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.MoveAndModify;
 
             return (dlgDataList);
         }

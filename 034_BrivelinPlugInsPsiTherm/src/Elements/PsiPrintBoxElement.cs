@@ -298,7 +298,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         {
             return true;
         }
-        public CyMath.IGeo3D ResizeData
+        public Torvolio.CyMath.IGeo3D ResizeData
         {
             get
             {
@@ -306,7 +306,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                 return new Poly3(this.GetPoly2D());
             }
         }
-        public CyMath.Plane ResizePlane
+        public Torvolio.CyMath.Plane ResizePlane
         {
             get
             {

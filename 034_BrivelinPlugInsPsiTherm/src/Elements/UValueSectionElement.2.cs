@@ -5,12 +5,8 @@ using System.Drawing;
 using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Materials;
-using Brivelin.AECPlus.GeoTools;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Brivelin.CyCore.DocPropGroups;
-using Brivelin.CyCore.Drawing;
-using Brivelin.CyCore.Tags;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.UndoRedo;
@@ -21,7 +17,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Brivelin.BridaRen.Lib3D;
 using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm.Dialogs;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
@@ -617,7 +612,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         /// <param name="foilObjects"></param>
         /// <param name="desProps"></param>
         /// <returns></returns>
-        public bool Calc(Brivelin.CyCore.Collections.BaseObjectCollList foilObjects, UValueSectionProperties desProps)
+        public bool Calc(Torvolio.CyCore.Collections.BaseObjectCollList foilObjects, UValueSectionProperties desProps)
         {
             try
             {

@@ -93,9 +93,9 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraExpandableGroupBox1 = new Infragistics.Win.Misc.UltraExpandableGroupBox();
             this.ultraExpandableGroupBoxPanel1 = new Infragistics.Win.Misc.UltraExpandableGroupBoxPanel();
             this.ultraLabel1 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor1 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor1 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.checkBox1 = new System.Windows.Forms.CheckBox();
-            this.numericEditor2 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor2 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraGroupBox1 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraLabel2 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraOptionSet1 = new Infragistics.Win.UltraWinEditors.UltraOptionSet();
@@ -116,28 +116,28 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraExpandableGroupBoxPanel3 = new Infragistics.Win.Misc.UltraExpandableGroupBoxPanel();
             this.ultraGroupBox3 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraLabel5 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor3 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor3 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel6 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel7 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor4 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor4 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraGroupBox4 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraLabel8 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor5 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor5 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraGroupBox5 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraCheckEditor2 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraLabel9 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel10 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor6 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor6 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel11 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel12 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor7 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor7 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraGroupBox6 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraLabel13 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor8 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor8 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel14 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor9 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor9 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel15 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor10 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor10 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel16 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraCheckEditor3 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraExpandableGroupBox4 = new Infragistics.Win.Misc.UltraExpandableGroupBox();
@@ -145,14 +145,14 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraButton8 = new Infragistics.Win.Misc.UltraButton();
             this.ultraExpandableGroupBox5 = new Infragistics.Win.Misc.UltraExpandableGroupBox();
             this.ultraExpandableGroupBoxPanel5 = new Infragistics.Win.Misc.UltraExpandableGroupBoxPanel();
-            this.numericEditor11 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor11 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel17 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor12 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor12 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel18 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraCheckEditor4 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraTrackBar1 = new Infragistics.Win.UltraWinEditors.UltraTrackBar();
             this.ultraCheckEditor5 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
-            this.numericEditor13 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor13 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraCheckEditor6 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraLabel19 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel20 = new Infragistics.Win.Misc.UltraLabel();
@@ -168,7 +168,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraCheckEditor12 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraCheckEditor13 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraLabel21 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor14 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor14 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel22 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel23 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraTrackBar2 = new Infragistics.Win.UltraWinEditors.UltraTrackBar();
@@ -184,7 +184,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraGroupBox7 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraButton11 = new Infragistics.Win.Misc.UltraButton();
             this.ultraLabel25 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor15 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor15 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel26 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraOptionSet2 = new Infragistics.Win.UltraWinEditors.UltraOptionSet();
             this.ultraButton12 = new Infragistics.Win.Misc.UltraButton();
@@ -197,20 +197,20 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraButton13 = new Infragistics.Win.Misc.UltraButton();
             this.ultraButton14 = new Infragistics.Win.Misc.UltraButton();
             this.ultraLabel28 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor16 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor16 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel29 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel30 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor17 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor17 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel31 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraTextEditor1 = new Infragistics.Win.UltraWinEditors.UltraTextEditor();
             this.ultraLabel32 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor18 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor18 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel33 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel34 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor19 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor19 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel35 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraButton15 = new Infragistics.Win.Misc.UltraButton();
-            this.numericEditor20 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor20 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel36 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraRadioButton1 = new Infragistics.Win.UltraWinEditors.UltraRadioButton();
             this.ultraRadioButtonGroupManager1 = new Infragistics.Win.UltraWinEditors.UltraRadioButtonGroupManager(this.components);
@@ -235,7 +235,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraLabel42 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel43 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraExpandableGroupBoxPanel12 = new Infragistics.Win.Misc.UltraExpandableGroupBoxPanel();
-            this.numericEditor21 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor21 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraGroupBox9 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraLabel44 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraOptionSet4 = new Infragistics.Win.UltraWinEditors.UltraOptionSet();
@@ -249,7 +249,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraCheckEditor22 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraCheckEditor23 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraLabel46 = new Infragistics.Win.Misc.UltraLabel();
-            this.numericEditor22 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor22 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel47 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel48 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraTrackBar3 = new Infragistics.Win.UltraWinEditors.UltraTrackBar();
@@ -261,12 +261,12 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraCheckEditor27 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraCheckEditor28 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraExpandableGroupBoxPanel14 = new Infragistics.Win.Misc.UltraExpandableGroupBoxPanel();
-            this.numericEditor23 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor23 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel50 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraCheckEditor29 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraTrackBar4 = new Infragistics.Win.UltraWinEditors.UltraTrackBar();
             this.ultraCheckEditor30 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
-            this.numericEditor24 = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numericEditor24 = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraCheckEditor31 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
             this.ultraLabel51 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel52 = new Infragistics.Win.Misc.UltraLabel();
@@ -468,7 +468,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor1.MaxValue = 10d;
             this.numericEditor1.Name = A.ZT.L(46125);
             this.numericEditor1.Value = 1d;
-            this.numericEditor1.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor1.ValueChanged += new System.EventHandler(this.numericEditor1_ValueChanged);
             // 
             // checkBox1
@@ -486,7 +486,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor2.MaxValue = 10000d;
             this.numericEditor2.Name = A.ZT.L(46189);
             this.numericEditor2.Value = 1d;
-            this.numericEditor2.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor2.ValueChanged += new System.EventHandler(this.numericEditor2_ValueChanged);
             this.numericEditor2.Enter += new System.EventHandler(this.numericEditor2_Enter);
             this.numericEditor2.Leave += new System.EventHandler(this.numericEditor2_Leave);
@@ -850,7 +850,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor9.MinValue = -10000d;
             this.numericEditor9.Name = A.ZT.L(47522);
             this.numericEditor9.Value = 1d;
-            this.numericEditor9.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor9.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor9.ValueChanged += new System.EventHandler(this.value_ValueChanged);
             // 
             // ultraLabel15
@@ -870,7 +870,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor10.MinValue = -10000d;
             this.numericEditor10.Name = A.ZT.L(47566);
             this.numericEditor10.Value = 1d;
-            this.numericEditor10.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor10.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor10.ValueChanged += new System.EventHandler(this.value_ValueChanged);
             // 
             // ultraLabel16
@@ -946,7 +946,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor11.MaxValue = 10d;
             this.numericEditor11.Name = A.ZT.L(47839);
             this.numericEditor11.Value = 1d;
-            this.numericEditor11.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor11.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor11.ValueChanged += new System.EventHandler(this.numericEditor11_ValueChanged);
             // 
             // ultraLabel17
@@ -965,7 +965,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor12.MaxValue = 10d;
             this.numericEditor12.Name = A.ZT.L(47911);
             this.numericEditor12.Value = 1d;
-            this.numericEditor12.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor12.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             this.numericEditor12.ValueChanged += new System.EventHandler(this.numericEditor11_ValueChanged);
             // 
             // ultraLabel18
@@ -1747,7 +1747,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor21.MaxValue = 10000d;
             this.numericEditor21.Name = A.ZT.L(51613);
             this.numericEditor21.Value = 1d;
-            this.numericEditor21.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor21.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // ultraGroupBox9
             // 
@@ -1967,7 +1967,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor23.MaxValue = 10d;
             this.numericEditor23.Name = A.ZT.L(52633);
             this.numericEditor23.Value = 1d;
-            this.numericEditor23.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor23.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // ultraLabel50
             // 
@@ -2206,13 +2206,13 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// <summary>
         /// Four decimals, at most 10, starting at 1.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor1;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor1;
         private System.Windows.Forms.CheckBox checkBox1;
         /// <summary>
         /// Accepts up to 10000 and starts at 1. Enter and Leave are handled separately from
         /// ValueChanged.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor2;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor2;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox1;
         private Infragistics.Win.Misc.UltraLabel ultraLabel2;
         /// <summary>
@@ -2237,36 +2237,36 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraExpandableGroupBoxPanel ultraExpandableGroupBoxPanel3;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox3;
         private Infragistics.Win.Misc.UltraLabel ultraLabel5;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor3;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor3;
         private Infragistics.Win.Misc.UltraLabel ultraLabel6;
         private Infragistics.Win.Misc.UltraLabel ultraLabel7;
         /// <summary>
         /// Read-only with a range of -10000 to 10000 and no change handler; it only displays a
         /// value set from code.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor4;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor4;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox4;
         private Infragistics.Win.Misc.UltraLabel ultraLabel8;
         /// <summary>
         /// Read-only, yet it still raises groupValue_Changed, so values written from code reach the
         /// same handler as the check boxes in its section.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor5;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor5;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox5;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor2;
         private Infragistics.Win.Misc.UltraLabel ultraLabel9;
         private Infragistics.Win.Misc.UltraLabel ultraLabel10;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor6;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor6;
         private Infragistics.Win.Misc.UltraLabel ultraLabel11;
         private Infragistics.Win.Misc.UltraLabel ultraLabel12;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor7;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor7;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox6;
         private Infragistics.Win.Misc.UltraLabel ultraLabel13;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor8;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor8;
         private Infragistics.Win.Misc.UltraLabel ultraLabel14;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor9;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor9;
         private Infragistics.Win.Misc.UltraLabel ultraLabel15;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor10;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor10;
         private Infragistics.Win.Misc.UltraLabel ultraLabel16;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor3;
         private Infragistics.Win.Misc.UltraExpandableGroupBox ultraExpandableGroupBox4;
@@ -2274,9 +2274,9 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraButton ultraButton8;
         private Infragistics.Win.Misc.UltraExpandableGroupBox ultraExpandableGroupBox5;
         private Infragistics.Win.Misc.UltraExpandableGroupBoxPanel ultraExpandableGroupBoxPanel5;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor11;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor11;
         private Infragistics.Win.Misc.UltraLabel ultraLabel17;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor12;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor12;
         private Infragistics.Win.Misc.UltraLabel ultraLabel18;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor4;
         /// <summary>
@@ -2288,7 +2288,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// <summary>
         /// Whole numbers only, at most 50, starting at 10.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor13;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor13;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor6;
         private Infragistics.Win.Misc.UltraLabel ultraLabel19;
         private Infragistics.Win.Misc.UltraLabel ultraLabel20;
@@ -2313,7 +2313,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// still editing as well as on commit. The handler must tolerate being called several times
         /// for one edit.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor14;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor14;
         private Infragistics.Win.Misc.UltraLabel ultraLabel22;
         private Infragistics.Win.Misc.UltraLabel ultraLabel23;
         private Infragistics.Win.UltraWinEditors.UltraTrackBar ultraTrackBar2;
@@ -2336,7 +2336,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// <summary>
         /// Read-only, but its ValueChanged handler still fires when code writes to it.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor15;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor15;
         private Infragistics.Win.Misc.UltraLabel ultraLabel26;
         private Infragistics.Win.UltraWinEditors.UltraOptionSet ultraOptionSet2;
         private Infragistics.Win.Misc.UltraButton ultraButton12;
@@ -2357,24 +2357,24 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// Range is -1000 to 1000 with two decimals. numericEditor17 to 19 share this range and
         /// parameter_ValueChanged, starting at 0.08, -1.5, 0.12 and 0.04.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor16;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor16;
         private Infragistics.Win.Misc.UltraLabel ultraLabel29;
         private Infragistics.Win.Misc.UltraLabel ultraLabel30;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor17;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor17;
         private Infragistics.Win.Misc.UltraLabel ultraLabel31;
         private Infragistics.Win.UltraWinEditors.UltraTextEditor ultraTextEditor1;
         private Infragistics.Win.Misc.UltraLabel ultraLabel32;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor18;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor18;
         private Infragistics.Win.Misc.UltraLabel ultraLabel33;
         private Infragistics.Win.Misc.UltraLabel ultraLabel34;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor19;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor19;
         private Infragistics.Win.Misc.UltraLabel ultraLabel35;
         private Infragistics.Win.Misc.UltraButton ultraButton15;
         /// <summary>
         /// Whole numbers only, at most 1000, starting at 219. It feeds parameter_ValueChanged like
         /// the other curve inputs in its section.
         /// </summary>
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor20;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor20;
         private Infragistics.Win.Misc.UltraLabel ultraLabel36;
         private Infragistics.Win.UltraWinEditors.UltraRadioButton ultraRadioButton1;
         /// <summary>
@@ -2403,7 +2403,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraLabel ultraLabel42;
         private Infragistics.Win.Misc.UltraLabel ultraLabel43;
         private Infragistics.Win.Misc.UltraExpandableGroupBoxPanel ultraExpandableGroupBoxPanel12;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor21;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor21;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox9;
         private Infragistics.Win.Misc.UltraLabel ultraLabel44;
         private Infragistics.Win.UltraWinEditors.UltraOptionSet ultraOptionSet4;
@@ -2417,7 +2417,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor22;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor23;
         private Infragistics.Win.Misc.UltraLabel ultraLabel46;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor22;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor22;
         private Infragistics.Win.Misc.UltraLabel ultraLabel47;
         private Infragistics.Win.Misc.UltraLabel ultraLabel48;
         private Infragistics.Win.UltraWinEditors.UltraTrackBar ultraTrackBar3;
@@ -2429,12 +2429,12 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor27;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor28;
         private Infragistics.Win.Misc.UltraExpandableGroupBoxPanel ultraExpandableGroupBoxPanel14;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor23;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor23;
         private Infragistics.Win.Misc.UltraLabel ultraLabel50;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor29;
         private Infragistics.Win.UltraWinEditors.UltraTrackBar ultraTrackBar4;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor30;
-        private Brivelin.CyGUI.Controls.NumericEditor numericEditor24;
+        private Torvolio.CyGUI.Controls.NumericEditor numericEditor24;
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor31;
         private Infragistics.Win.Misc.UltraLabel ultraLabel51;
         private Infragistics.Win.Misc.UltraLabel ultraLabel52;

@@ -1,11 +1,9 @@
 using System;
 using System.Windows.Forms;
 using Infragistics.Win;
-using Aecplus;
 using A;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
-using Brivelin.PrilaZo.Tools;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Printout;
 

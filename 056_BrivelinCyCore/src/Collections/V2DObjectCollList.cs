@@ -228,6 +228,17 @@ namespace Torvolio.CyCore.Collections
 		public virtual void TrimToSize() { this.Capacity = this.count; }
 
 		/// <summary>
+		/// Transforms every object of the list by the matrix.
+		/// </summary>
+		public void Transform(Torvolio.CyMath.Matrix4 matrix)
+		{
+			for (int i = 0; i < this.count; i++)
+			{
+				if (this.items[i] != null) this.items[i].Transform(matrix);
+			}
+		}
+
+		/// <summary>
 		/// A shallow copy: the new list holds the same elements.
 		/// </summary>
 		public virtual object Clone()

@@ -79,6 +79,19 @@ namespace Torvolio.CyCore.Printing
 		}
 
 		/// <summary>
+		/// Lets the user choose the printer and its settings; false when the dialog was cancelled.
+		/// </summary>
+		public bool ShowPrintDialog()
+		{
+			using (PrintDialog dialog = new PrintDialog())
+			{
+				dialog.Document = this;
+				dialog.UseEXDialog = true;
+				return dialog.ShowDialog(Application.MDIWindow) == DialogResult.OK;
+			}
+		}
+
+		/// <summary>
 		/// Prints the whole view.
 		/// </summary>
 		public void PrintView(IViewMap viewMap)

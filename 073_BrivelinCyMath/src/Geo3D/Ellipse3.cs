@@ -115,7 +115,7 @@ namespace Torvolio.CyMath.Geo3D
     {
       Matrix4 frame = new Plane(normal, center).CreateMatrix();
       frame.Origin = center;
-      return Matrix4.RotationZ(angle) * frame;
+      return Matrix4.RotationZ(-angle) * frame;
     }
 
     /// <summary>

@@ -5,24 +5,13 @@ using System.Drawing;
 
 using Torvolio.CyCore;
 using Torvolio.CaltaRa;
-using Brivelin.CyAEC.CyPlugIn;
-using Brivelin.CyAEC.CyVisualPlugIn;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyGUI.Base;
-using Brivelin.CyGUI.Tables;
-using Brivelin.CyGUI.Attributes;
-using Brivelin.CyMath.Elements;
-using Brivelin.CyAEC.CyUI;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
-using Brivelin.PrilaZo.PropertyGrid;
-using Brivelin.PrilaZo.Tables;
-using Brivelin.CyGUI.Element;
-using Brivelin.CyCore.Elements;
 using Torvolio.CyGUI;
 using Brivelin.PlugIns.PsiTherm.Utils;
-using Brivelin.CyGUI.Icons;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Boundarys
 {

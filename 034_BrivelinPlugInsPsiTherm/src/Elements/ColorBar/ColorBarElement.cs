@@ -15,10 +15,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 	using Torvolio.CaltaRa.Elements;
 
 	using Torvolio.CyCore.Collections;
-	using Brivelin.CyCore.Rendering;
 	using Torvolio.CyCore.V2D;
-	using Brivelin.CyCore.V2D.Convert;
-	using Brivelin.CyCore.V3D;
 	using Torvolio.CyCore.Dragging;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyCore.Text;

@@ -13,7 +13,6 @@ using Torvolio.CyCore.Dragging;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyCore.V2D;
-using Brivelin.CyCore.V3D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
@@ -119,13 +118,13 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 		public override bool IsMutableBy(Modifications modification)
 		{
-			if (Brivelin.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.CreateDelete))
+			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.CreateDelete))
 				return true;
 
-			if (Brivelin.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.ObjectProperties))
+			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.ObjectProperties))
 				return true;
 
-			if (Brivelin.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.GeometricProperties))
+			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.GeometricProperties))
 				return true;
 
 			return false;

@@ -299,11 +299,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.textEditSectionNumber = new Infragistics.Win.UltraWinEditors.UltraTextEditor();
 			this.uGroupBox2 = new Infragistics.Win.Misc.UltraGroupBox();
 			this.ultraLabel2 = new Infragistics.Win.Misc.UltraLabel();
-			this.numericEditor5 = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditor5 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblfhoehemaxhoRr = new Infragistics.Win.Misc.UltraLabel();
-			this.numericEditor7 = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditor7 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblfhoehemaxhoRl = new Infragistics.Win.Misc.UltraLabel();
-			this.numericEditor8 = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditor8 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.textEditSectionText = new Infragistics.Win.UltraWinEditors.UltraTextEditor();
 			this.lblSectionNumber = new Infragistics.Win.Misc.UltraLabel();
 			this.lblMaxAmplitudeheight = new Infragistics.Win.Misc.UltraLabel();
@@ -312,15 +312,15 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.chkBoxTrapez = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
 			this.chkBoxCurve = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
 			this.uGroupBox4 = new Infragistics.Win.Misc.UltraGroupBox();
-			this.numericEditor2 = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditor2 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblInvertingLeft = new Infragistics.Win.Misc.UltraLabel();
 			this.lblFullAmplitude = new Infragistics.Win.Misc.UltraLabel();
 			this.lblShowAreaShow = new Infragistics.Win.Misc.UltraLabel();
-			this.numericEditor1 = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditor1 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.ultraToolTipManager1 = new Infragistics.Win.UltraWinToolTip.UltraToolTipManager(this.components);
 			this.lblHoehedesdasbild = new Infragistics.Win.Misc.UltraLabel();
 			this.uGroupBox1 = new Infragistics.Win.Misc.UltraGroupBox();
-			this.colorSelectorFill = new Brivelin.CyGUI.Controls.ColorSelection.ColorSelector();
+			this.colorSelectorFill = new Torvolio.CyGUI.Controls.ColorSelection.ColorSelector();
 			this.lblHoehedesdasbild2 = new Infragistics.Win.Misc.UltraLabel();
 			this.trackBarFillColor = new Infragistics.Win.UltraWinEditors.UltraTrackBar();
 			this.lblTransparent = new Infragistics.Win.Misc.UltraLabel();
@@ -329,12 +329,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.ultraGroupBox1 = new Infragistics.Win.Misc.UltraGroupBox();
 			this.ultraTrackBarSymFillColor = new Infragistics.Win.UltraWinEditors.UltraTrackBar();
 			this.ultraLabel1 = new Infragistics.Win.Misc.UltraLabel();
-			this.colorSelectorSymFill = new Brivelin.CyGUI.Controls.ColorSelection.ColorSelector();
+			this.colorSelectorSymFill = new Torvolio.CyGUI.Controls.ColorSelection.ColorSelector();
 			this.lblMaHegde = new Infragistics.Win.Misc.UltraLabel();
-			this.numericEditor4 = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditor4 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.uGroupBox5 = new Infragistics.Win.Misc.UltraGroupBox();
 			this.uGroupBox7 = new Infragistics.Win.Misc.UltraGroupBox();
-			this.numericEditor3 = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numericEditor3 = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblTransparent2 = new Infragistics.Win.Misc.UltraLabel();
 			this.ultraLabel4 = new Infragistics.Win.Misc.UltraLabel();
 			((System.ComponentModel.ISupportInitialize)(this.utaSection)).BeginInit();
@@ -434,7 +434,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor5.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor5.TabIndex = 34;
 			this.numericEditor5.Value = 1;
-			this.numericEditor5.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblfhoehemaxhoRr
 			// 
@@ -461,7 +461,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor7.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor7.TabIndex = 32;
 			this.numericEditor7.Value = 1;
-			this.numericEditor7.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor7.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblfhoehemaxhoRl
 			// 
@@ -488,7 +488,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor8.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor8.TabIndex = 21;
 			this.numericEditor8.Value = 1;
-			this.numericEditor8.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor8.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// textEditSectionText
 			// 
@@ -668,7 +668,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor1.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor1.TabIndex = 34;
 			this.numericEditor1.Value = 1;
-			this.numericEditor1.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// ultraToolTipManager1
 			// 
@@ -852,7 +852,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor4.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor4.TabIndex = 36;
 			this.numericEditor4.Value = 1;
-			this.numericEditor4.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblFullAmplitude
 			// 

@@ -408,7 +408,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		{
 			if (destination == null)
 			{
-				throw new CyUtil.BaseArgumentNullException("destination");
+				throw new Torvolio.PrilaZo.BaseArgumentNullException("destination");
 			}
 
 			// Copying onto itself would only rewrite the same values, so it returns early.
@@ -421,7 +421,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 			if (dest == null)
 			{
-				throw new CyUtil.BaseArgumentException("destination must be castable into an EvaluationLineProperties", "destination");
+				throw new Torvolio.PrilaZo.BaseArgumentException("destination must be castable into an EvaluationLineProperties", "destination");
 			}
 
 			// Base values are copied before this class's own fields.

@@ -12,7 +12,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 	/// <summary>
 	/// Summary description for ToolEvaluationLine.
 	/// </summary>
-	public class ToolEvaluationLine : CyCore.Tools.ToolPolygon
+	public class ToolEvaluationLine : Torvolio.CyCore.Tools.ToolPolygon
 	{
 		/// <summary>
 		/// Number of clicks that finishes the tool: start point, end point and a third point.
@@ -21,9 +21,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 		private EvaluationLineProperties evaProps;
 
-		internal Brivelin.CyMath.Geo2D.Poly2 smallBoarder = new Poly2();
+		internal Torvolio.CyMath.Geo2D.Poly2 smallBoarder = new Poly2();
 
-		public ToolEvaluationLine(CyCore.Document doc, CyCore.BFoil foil, string undoText)
+		public ToolEvaluationLine(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText)
 			: base(doc, foil, undoText)
 		{
 			// Points are allowed outside the working plane.
@@ -44,11 +44,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		/// <summary>
 		/// Gets the properties of the current tool to create a new object.
 		/// </summary>
-		public override CyCore.Collections.BasePropertiesCollList Properties
+		public override Torvolio.CyCore.Collections.BasePropertiesCollList Properties
 		{
 			get
 			{
-				CyCore.Collections.BasePropertiesCollList properties = new CyCore.Collections.BasePropertiesCollList();
+				Torvolio.CyCore.Collections.BasePropertiesCollList properties = new Torvolio.CyCore.Collections.BasePropertiesCollList();
 				int index = properties.Add(evaProps);
 				return properties;
 			}
@@ -124,7 +124,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 						return Result.Finished;
 					}
 
-					CyCore.BFoil foil = this.startViewMap.ViewFoil;
+					Torvolio.CyCore.BFoil foil = this.startViewMap.ViewFoil;
 					PsiDetailElement detail = PsiDetailElement.Find(foil);
 
 					if (detail == null)
@@ -170,12 +170,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			}
 			catch (Exception exception)
 			{
-				CyUtil.Logging.Log(this, exception.StackTrace, LoggingType.Error);
+				Torvolio.PrilaZo.Logging.Log(this, exception.StackTrace, LoggingType.Error);
 				return Result.Error;
 			}
 		}
 
-		public override void SetCurrentPoint(CyMath.Vector3 newPos, bool doSnapping)
+		public override void SetCurrentPoint(Torvolio.CyMath.Vector3 newPos, bool doSnapping)
 		{
 			base.SetCurrentPoint(newPos, doSnapping);
 		}

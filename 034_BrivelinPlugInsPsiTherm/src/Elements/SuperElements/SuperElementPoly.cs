@@ -430,7 +430,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
 
         lp1.LineColor = Color.Red;
         fp1.FillColor = Color.Yellow;
-        fp1.FillStyle = Brivelin.CyGUI.Drawing.FillStyle.Solid;
+        fp1.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Solid;
         AddsSchematicReps(viewMan, lp1, fp1);
         return;
       }

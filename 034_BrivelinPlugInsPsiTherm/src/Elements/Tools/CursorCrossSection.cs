@@ -9,7 +9,6 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Collections;
-using Brivelin.CyGUI.Base.Controls;
 using Torvolio.CyGUI.Base;
 using Brivelin.PlugIns.PsiTherm.Elements.FemParts;
 using Brivelin.PlugIns.PsiTherm.Elements.Settings;

@@ -48,10 +48,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			{
 			case 1:
 				// In state 1 the status text also says that Enter finishes the tool.
-				Brivelin.CyCore.Application.StatusbarText = Strings.strEditMaterialTrans02 + A.ZT.L(60433) + Strings.strStatusToolDoneByEnter;
+				Torvolio.CyCore.Application.StatusbarText = Strings.strEditMaterialTrans02 + A.ZT.L(60433) + Strings.strStatusToolDoneByEnter;
 				return;
 			default:
-				Brivelin.CyCore.Application.StatusbarText = Strings.strEditMaterialTrans01;
+				Torvolio.CyCore.Application.StatusbarText = Strings.strEditMaterialTrans01;
 				return;
 			}
 		}

@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using System.Timers;
 using Brivelin.PlugIns.PsiTherm.Forms;
 using Torvolio.CyCore;
-using Brivelin.CyCore.BFoils;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
@@ -12,7 +11,6 @@ using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
-using Brivelin.CyPlugIn.Tools;
 using Brivelin.PlugIns.PsiTherm.Items;
 using Brivelin.PlugIns.PsiTherm.V2D;
 

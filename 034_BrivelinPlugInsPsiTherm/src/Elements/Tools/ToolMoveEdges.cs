@@ -15,7 +15,6 @@ using System.Timers;
 using Brivelin.PlugIns.PsiTherm.Items;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
-using DTCObjects;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 {
@@ -78,7 +77,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
         }
 
         public ToolMoveEdges(IViewMap viewMap, Document doc, BFoil foil,
-            string undoText, Brivelin.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode, bool showOptionsControl)
+            string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode, bool showOptionsControl)
             : base(doc, foil, undoText, cursor, exclusiveMode, 3)
         {
             // All other tools are disabled while this one collects its three points.
@@ -100,27 +99,27 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
         {
             if (Count == 0)
             {
-                CyCore.Application.StatusbarText = string.Format(A.ZT.L(60465),
+                Torvolio.CyCore.Application.StatusbarText = string.Format(A.ZT.L(60465),
                     ResourceHelper.GetString(A.ZT.L(25628)),
-                    CyMath.Util.Round(CurrentPoint.x, 2),
-                    CyMath.Util.Round(CurrentPoint.y, 2),
-                    CyMath.Util.Round(CurrentPoint.z, 2));
+                    Torvolio.CyMath.Util.Round(CurrentPoint.x, 2),
+                    Torvolio.CyMath.Util.Round(CurrentPoint.y, 2),
+                    Torvolio.CyMath.Util.Round(CurrentPoint.z, 2));
             }
             else if (Count == 1)
             {
-                CyCore.Application.StatusbarText = string.Format(A.ZT.L(60465),
+                Torvolio.CyCore.Application.StatusbarText = string.Format(A.ZT.L(60465),
                     ResourceHelper.GetString(A.ZT.L(25663)), // Start point = 
-                    CyMath.Util.Round(CurrentPoint.x, 2),
-                    CyMath.Util.Round(CurrentPoint.y, 2),
-                    CyMath.Util.Round(CurrentPoint.z, 2));
+                    Torvolio.CyMath.Util.Round(CurrentPoint.x, 2),
+                    Torvolio.CyMath.Util.Round(CurrentPoint.y, 2),
+                    Torvolio.CyMath.Util.Round(CurrentPoint.z, 2));
             }
             else if (Count == 2)
             {
-                CyCore.Application.StatusbarText = string.Format(A.ZT.L(60465),
+                Torvolio.CyCore.Application.StatusbarText = string.Format(A.ZT.L(60465),
                     ResourceHelper.GetString(A.ZT.L(25698)), // End point = 
-                    CyMath.Util.Round(CurrentPoint.x, 2),
-                    CyMath.Util.Round(CurrentPoint.y, 2),
-                    CyMath.Util.Round(CurrentPoint.z, 2));
+                    Torvolio.CyMath.Util.Round(CurrentPoint.x, 2),
+                    Torvolio.CyMath.Util.Round(CurrentPoint.y, 2),
+                    Torvolio.CyMath.Util.Round(CurrentPoint.z, 2));
             }
         }
 
@@ -185,7 +184,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                     Reset();// Remove highlighting for selected stuff
                 }
             }
-            catch (CyUtil.BaseException) { }
+            catch (Torvolio.PrilaZo.BaseException) { }
             catch (Exception e) { Logging.Log(this, A.ZT.L(60438), e); }
 
             return result;

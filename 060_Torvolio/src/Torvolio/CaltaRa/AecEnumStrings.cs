@@ -64,6 +64,10 @@ namespace Torvolio.CaltaRa
 		Shutters,
 		Railings,
 		Fences,
-		PowerSymbols
+		PowerSymbols,
+		LightBulbllComponent,
+		RadiatorComponent,
+		LightStripComponent,
+		PLUFile
 	}
 }

@@ -1001,17 +1001,17 @@ namespace Torvolio.CyNcStruct
 			double rx;
 			double ry;
 			double rz;
-			double sy = -matrix[2, 0];
+			double sy = matrix[0, 2];
 			if (Math.Abs(sy) < 1.0 - 1e-12)
 			{
 				ry = Math.Asin(sy);
-				rx = Math.Atan2(matrix[2, 1], matrix[2, 2]);
-				rz = Math.Atan2(matrix[1, 0], matrix[0, 0]);
+				rx = Math.Atan2(-matrix[1, 2], matrix[2, 2]);
+				rz = Math.Atan2(-matrix[0, 1], matrix[0, 0]);
 			}
 			else
 			{
 				ry = (sy > 0) ? 0.5 * Math.PI : -0.5 * Math.PI;
-				rx = Math.Atan2(-matrix[1, 2], matrix[1, 1]);
+				rx = Math.Atan2(matrix[2, 1], matrix[1, 1]);
 				rz = 0.0;
 			}
 			if (Math.Abs(rx) > 1e-12 || Math.Abs(ry) > 1e-12 || Math.Abs(rz) > 1e-12)

@@ -707,6 +707,19 @@ namespace Torvolio.CaltaRa.Materials
 			this.visuMaterialIndex = index;
 		}
 
+		/// <summary>
+		/// Points the material at the visualization material its index names in the list: after an
+		/// element was copied with its visualization materials, the copied properties use the
+		/// copy's materials instead of the source's. Nothing changes for an index outside the list.
+		/// </summary>
+		public void RestoreVisuMaterialReference(MaterialList visuMaterials)
+		{
+			if(visuMaterials == null || this.visuMaterialIndex < 0 || this.visuMaterialIndex >= visuMaterials.Count)
+				return;
+
+			this.visuMaterial = visuMaterials[this.visuMaterialIndex];
+		}
+
 		public void CollectItems(MaterialList materials, TextureList textures, DictionaryEntryList strings)
 		{
 			// Each material and its textures are collected only once, even when several AEC

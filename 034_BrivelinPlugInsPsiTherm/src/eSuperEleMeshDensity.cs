@@ -1,0 +1,13 @@
+namespace Brivelin.PlugIns.PsiTherm
+{
+  /// <summary>
+  /// The mesh density of a material area (super element) of a detail.
+  /// </summary>
+  public enum eSuperEleMeshDensity
+  {
+    veryTenuous,
+    tenuous,
+    middle,
+    gross
+  }
+}
