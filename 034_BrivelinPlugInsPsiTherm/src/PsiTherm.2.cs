@@ -175,7 +175,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				// The entry goes into Tools > user plug-ins and calls OnInsertCategory.
 				PlugInMenuEntry menuDox = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuText"),
-					MenuCategories.Tools, SubMenuCategories.ToolsUserPlugIns,
+					MenuCategories.Tools, SubMenuCategories.ToolsPlugIns,
 					new MenuEntryEventHandler(this.OnInsertCategory));
 				plugInHost.MenuAddEntry(menuDox);
 
@@ -781,7 +781,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
 				// The detail outline is drawn with a light grey fill at alpha 100 of 255, about
 				// 39% opacity, and a black dotted line 0.18 wide.
-				Filled2DProperties prop0 = new Filled2DProperties(typeof(PsiDetailElement), 0 , Filled2DType.Shape);
+				Filled2DProperties prop0 = new Filled2DProperties(typeof(PsiDetailElement), 0 , Filled2DType.Poly);
 				prop0.FillProps.FillStyle = FillStyle.Solid;
 				prop0.FillProps.FillColor = System.Drawing.Color.FromArgb(100,colorFillNet.R,colorFillNet.G,colorFillNet.B);
 
@@ -817,7 +817,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				ebProp.FillProps.FillColor = System.Drawing.Color.FromArgb(80,colorFillNet.R,colorFillNet.G,colorFillNet.B);
 				_plugInHost.RegisterBasePropertiesObject(ebProp);
 
-				Filled2DProperties prop4 = new Filled2DProperties(typeof(SuperElementPoly),0 , Filled2DType.Shape);
+				Filled2DProperties prop4 = new Filled2DProperties(typeof(SuperElementPoly),0 , Filled2DType.Poly);
 				prop4.WithScaling = false;
 				plugInHost.RegisterBasePropertiesObject(prop4);
 
@@ -832,7 +832,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				ebProp.FillProps.FillColor = System.Drawing.Color.FromArgb(80,colorFillNet.R,colorFillNet.G,colorFillNet.B);
 				_plugInHost.RegisterBasePropertiesObject(ebProp);
 
-				prop4 = new Filled2DProperties(typeof(SuperCrossSecElement), 0 , Filled2DType.Shape);
+				prop4 = new Filled2DProperties(typeof(SuperCrossSecElement), 0 , Filled2DType.Poly);
 				prop4.WithScaling = false;
 				plugInHost.RegisterBasePropertiesObject(prop4);
 
@@ -852,7 +852,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				BoundaryPropertries prop5 = new BoundaryPropertries(typeof(BoundaryElement),iBoundaryType, BoundaryType.inside);
 				_plugInHost.RegisterBasePropertiesObject(prop5);
 
-				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Shape);
+				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Poly);
 				prop4.LineProps.LineColor = System.Drawing.Color.Orange;
 				prop4.LineProps.PenStyle = PenStyle.Solid;
 				prop4.LineProps.Width=0.25f;
@@ -863,7 +863,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				prop5 = new BoundaryPropertries(typeof(BoundaryElement), iBoundaryType,BoundaryType.outside);
 				_plugInHost.RegisterBasePropertiesObject(prop5);
 
-				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Shape);
+				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Poly);
 				prop4.LineProps.LineColor = System.Drawing.Color.Blue;
 				prop4.LineProps.PenStyle = PenStyle.Solid;
 				prop4.LineProps.Width=0.5f;
@@ -874,9 +874,9 @@ namespace Brivelin.PlugIns.PsiTherm
 				prop5 = new BoundaryPropertries(typeof(BoundaryElement), iBoundaryType, BoundaryType.free);
 				_plugInHost.RegisterBasePropertiesObject(prop5);
 
-				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Shape);
+				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Poly);
 				prop4.LineProps.LineColor =  System.Drawing.Color.Black;
-				prop4.LineProps.PenStyle = PenStyle.ShortDash;
+				prop4.LineProps.PenStyle = PenStyle.Dash;
 				prop4.LineProps.Width=0.5f;
 				prop4.WithScaling=false;
 				plugInHost.RegisterBasePropertiesObject(prop4);
@@ -905,7 +905,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				printProperty.FillProps.FillStyle = FillStyle.Solid;
 				printProperty.FillProps.FillColor = System.Drawing.Color.Silver;
 				// The box is created as Poly, but this line makes Rect the type that takes effect.
-				printProperty.Filled2DType = Filled2DType.Rect;
+				printProperty.Filled2DType = Filled2DType.Rectangle;
 				printProperty.WithScaling=false;
 				_plugInHost.RegisterBasePropertiesObject(printProperty);
 				//------Color-Bar base properties
@@ -947,25 +947,25 @@ namespace Brivelin.PlugIns.PsiTherm
 				//define category specific menu --------
 				PlugInMenuEntry menuDxxTools4 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermSettings")//Settings
-                    , MenuCategories.Settings, SubMenuCategories.SettingsUserPlugIns,
+                    , MenuCategories.Settings, SubMenuCategories.ConfigPlugIn,
 					new MenuEntryEventHandler(this.OnSettingsCategory));
 				_plugInHost.MenuAddEntry(menuDxxTools4);
 
 				PlugInMenuEntry menuDxxTools1 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermUtilitie")
-                    ,MenuCategories.File, SubMenuCategories.FileUserPlugIns,
+                    ,MenuCategories.File, SubMenuCategories.ToolsPlugIns,
 					new MenuEntryEventHandler(this.OnOpenPSIModuleFile));
 				_plugInHost.MenuAddEntry(menuDxxTools1);
 
 				PlugInMenuEntry menuDxxTools2 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermImportBB2")
-                    , MenuCategories.File, SubMenuCategories.FileUserPlugIns,
+                    , MenuCategories.File, SubMenuCategories.ToolsPlugIns,
 					new MenuEntryEventHandler(this.OnOpenBB2Model));
 				_plugInHost.MenuAddEntry(menuDxxTools2);
 
 				PlugInMenuEntry menuDxxTools3 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermGenerateModule")
-                    , MenuCategories.File, SubMenuCategories.FileUserPlugIns,
+                    , MenuCategories.File, SubMenuCategories.ToolsPlugIns,
 					new MenuEntryEventHandler(this.OnOpenPsiBBReportFactory));
 				_plugInHost.MenuAddEntry(menuDxxTools3);
 
@@ -973,13 +973,13 @@ namespace Brivelin.PlugIns.PsiTherm
 				// View > Windows, each entry calling the same handler.
 				PlugInMenuEntry _menuDxBar = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermGenerateModule"), 
-					MenuCategories.View, SubMenuCategories.ViewWindows,
+					MenuCategories.View, SubMenuCategories.ViewForms,
 					new MenuEntryEventHandler(this.OnOpenPsiBBReportFactory));
 				_plugInHost.MenuAddEntry(_menuDxBar);
 
 				PlugInMenuEntry _menuDxBar2 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermImportBB2"), 
-					MenuCategories.View, SubMenuCategories.ViewWindows,
+					MenuCategories.View, SubMenuCategories.ViewForms,
 					new MenuEntryEventHandler(this.OnOpenBB2Model));
 				_plugInHost.MenuAddEntry(_menuDxBar2);
 

@@ -411,7 +411,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
                 parentBase.ViewProps.ObjectName = title;
                 parentBase.ViewProps.Scale = childViewMan.Scale;
-                parentBase.FireAppliedData();
+                parentBase.FireAppliedData(null);
             }
             catch (Exception ee)
             {
@@ -547,7 +547,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
             childBase.ViewProps.ObjectName = title;
             childBase.ViewProps.Scale = childViewMan.Scale;
-            childBase.FireAppliedData();
+            childBase.FireAppliedData(null);
         }
         #endregion Main-Instance
 

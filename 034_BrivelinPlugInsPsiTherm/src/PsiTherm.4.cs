@@ -203,7 +203,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     if (baseProps == null) baseProps = new PsiNetProperties(typeof(PsiNetElement), 0);
                     PsiNetElement netElem = new PsiNetElement(detailElem.Document, baseProps);
                     detailElem.Document.InsertExclusively(netElem, view.ViewMap);
-                    int posNr = detailElem.AddChildElement(netElem);
+                    int posNr = detailElem.AddChildElement(netElem, false);
                 }
 
                 BaseObjectCollList heatFlowColorElemsList = detailElem.FindChildren(typeof(HeatFlowColorElement), false);

@@ -25,9 +25,7 @@ using CyCore_PlugIn_CategoryToolsData=Torvolio.CyCore.PlugIn.CategoryToolsData;
 using CyCore_Tools_Tool=Torvolio.CyCore.Tools.Tool;
 using CyCore_Tools_ToolPolygon=Torvolio.CyCore.Tools.ToolPolygon;
 using CyCore_Tools_ToolRectangle=Torvolio.CyCore.Tools.ToolRectangle;
-using CyCore_View=Torvolio.CyCore.View;
 using CyCore_ViewEventArgs=Torvolio.CyCore.ViewEventArgs;
-using CyCore_ViewMap=Torvolio.CyCore.ViewMap;
 using CyCore_ViewMap2D=Torvolio.CyCore.ViewMap2D;
 using CyCore_ViewMapGeo=Torvolio.CyCore.ViewMapGeo;
 using CyCore_ViewMan=Torvolio.CyCore.ViewMan;
@@ -36,7 +34,6 @@ using CyGUI_Base_AddDialogPagesEventArgs=Torvolio.CyGUI.Base.AddDialogPagesEvent
 using CyGUI_Base_CyDialogData=Torvolio.CyGUI.Base.CyDialogData;
 using CyGUI_Base_CyDialogPage=Torvolio.CyGUI.Base.CyDialogPage;
 using CyGUI_Base_CyPageNode=Torvolio.CyGUI.Base.CyPageNode;
-using CyMath_VEC3D=Torvolio.CyMath.VEC3D;
 using CyPlugIn_IPlugIn=Torvolio.CyPlugIn.IPlugIn;
 using CyPlugIn_MDIParentToolEventHandlerArgs=Torvolio.CyPlugIn.MDIParentToolEventHandlerArgs;
 using CyPlugIn_eMDIParentToolEventHandlerTyp=Torvolio.CyPlugIn.eMDIParentToolEventHandlerTyp;
@@ -781,7 +778,7 @@ namespace Brivelin.PlugIns.PsiTherm
 	                        // This uses the same guards as the surface tool, but starts a
 	                        // closed-polyline tool instead of a convex rectangle.
 	                        CyCore_Tools_Tool tcreate = new ToolCreateElementsCreateSurfaceWithU(view.Document, view.ActiveFoil, Resources.Strings.strTTCreateSurfaceWithU,
-	                            CyCore_Tools_ToolPolygon.PolyType.tClosedPolyline);
+	                            CyCore_Tools_ToolPolygon.PolyType.Closed);
 	                        view.Document.ToolStack.Push(tcreate, true);
 	                    }
 	                }

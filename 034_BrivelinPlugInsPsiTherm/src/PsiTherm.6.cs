@@ -150,7 +150,7 @@ namespace Brivelin.PlugIns.PsiTherm
           // The colour bar is bound to the detail element of the view held by bq.TheViewRef, not
           // of the view passed in.
           pushTool(view, v => new ToolColorBar(PsiDetailElement.Find(bq.TheViewRef.ViewMap.ViewFoil),
-            v.Document, v.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(10413)), Tool.ExclusiveMode.None));
+            v.Document, v.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(10413)), Tool.ExclusiveMode.Nestable));
         }
       }
       catch (Exception err)
@@ -168,7 +168,7 @@ namespace Brivelin.PlugIns.PsiTherm
         if (!bq.atv(true) && view != null && view.IsGraphicView && view.Document != null)
         {
           Tool tool = new ToolMaterialLegend(PsiDetailElement.Find(bq.TheViewRef.ViewMap.ViewFoil),
-            view.Document, view.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(4367)), Tool.ExclusiveMode.None);
+            view.Document, view.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(4367)), Tool.ExclusiveMode.Nestable);
           view.Document.ToolStack.Push(tool, true);
         }
       }
@@ -184,7 +184,7 @@ namespace Brivelin.PlugIns.PsiTherm
         if (!bq.atv(true) && view != null && view.IsGraphicView && view.Document != null)
         {
           Tool tool = new ToolBoundaryLegend(PsiDetailElement.Find(bq.TheViewRef.ViewMap.ViewFoil),
-            view.Document, view.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(4609)), Tool.ExclusiveMode.None);
+            view.Document, view.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(4609)), Tool.ExclusiveMode.Nestable);
           view.Document.ToolStack.Push(tool, true);
         }
       }
@@ -198,7 +198,7 @@ namespace Brivelin.PlugIns.PsiTherm
       // The rectangle and slope extenders differ only in the extend type; both use rotated
       // rectangles and the value 5 where the point tools pass 2.
       pushTool(view, v => new ExtendPsiDetailTool(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(4851)), null, Tool.ExclusiveMode.None, 5,
+        ResourceHelper.GetString(EncodedStrings.Get(4851)), null, Tool.ExclusiveMode.Nestable, 5,
         ToolRectangle.RectType.Rotated, true,
         ExtendPsiDetailTool.ePsiDetailExtendType.rectFree, ExtendPsiDetailTool.ePsiDetailHandleType.all));
     }
@@ -206,7 +206,7 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolExtendDetailSlope(IView view, Guid id)
     {
       pushTool(view, v => new ExtendPsiDetailTool(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5018)), null, Tool.ExclusiveMode.None, 5,
+        ResourceHelper.GetString(EncodedStrings.Get(5018)), null, Tool.ExclusiveMode.Nestable, 5,
         ToolRectangle.RectType.Rotated, true,
         ExtendPsiDetailTool.ePsiDetailExtendType.pointsInSlope, ExtendPsiDetailTool.ePsiDetailHandleType.all));
     }
@@ -214,7 +214,7 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolExtendDetailPoint(IView view, Guid id)
     {
       pushTool(view, v => new ExtendPsiDetailToolPoint(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5136)), null, Tool.ExclusiveMode.None, 2, false,
+        ResourceHelper.GetString(EncodedStrings.Get(5136)), null, Tool.ExclusiveMode.Nestable, 2, false,
         ExtendPsiDetailToolPoint.ePsiDetailHandleType.all));
     }
 
@@ -225,7 +225,7 @@ namespace Brivelin.PlugIns.PsiTherm
         // Unlike pushTool, this path has no try/catch, so an exception from the constructor or
         // Push reaches the caller.
         Tool tool = new ExtendPsiDetailToolAddPoint(view.ViewMap, view.Document, view.ActiveFoil,
-          ResourceHelper.GetString(EncodedStrings.Get(5254)), null, Tool.ExclusiveMode.None, 2);
+          ResourceHelper.GetString(EncodedStrings.Get(5254)), null, Tool.ExclusiveMode.Nestable, 2);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -233,20 +233,20 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolExtendDetailBoundaryPoint(IView view, Guid id)
     {
       pushTool(view, v => new ExtendPsiDetailToolPoint(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5136)), null, Tool.ExclusiveMode.None, 2, false,
+        ResourceHelper.GetString(EncodedStrings.Get(5136)), null, Tool.ExclusiveMode.Nestable, 2, false,
         ExtendPsiDetailToolPoint.ePsiDetailHandleType.boundaryAndUValues));
     }
 
     private static void OnToolMoveEdges(IView view, Guid id)
     {
       pushTool(view, v => new ToolMoveEdges(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5484)), null, Tool.ExclusiveMode.None, false));
+        ResourceHelper.GetString(EncodedStrings.Get(5484)), null, Tool.ExclusiveMode.Nestable, false));
     }
 
     private void OnToolChangeMaterial(IView view, Guid id)
     {
       pushTool(view, v => new ToolChangeMaterial(v.ViewMap, v.Document, v.ActiveFoil,
-        Strings.strEditMaterialTrans, Tool.ExclusiveMode.None));
+        Strings.strEditMaterialTrans, Tool.ExclusiveMode.Nestable));
     }
 
     private static void OnNoOpCommand(IView view, Guid id)
@@ -286,7 +286,7 @@ namespace Brivelin.PlugIns.PsiTherm
           return;
         }
 
-        Tool tool = new ToolModule(symbol, view.Document, view.ActiveFoil, Strings.strModuleInsert, Tool.ExclusiveMode.None);
+        Tool tool = new ToolModule(symbol, view.Document, view.ActiveFoil, Strings.strModuleInsert, Tool.ExclusiveMode.Nestable);
         view.Document.ToolStack.Push(tool, true);
       }
       catch (Exception err)

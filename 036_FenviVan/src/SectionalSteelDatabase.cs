@@ -4,119 +4,118 @@ using System.Text;
 using System.Xml;
 using Torvolio.PrilaZo;
 using FenviVan.MelvaTix;
+using ResourceHelper = FenviVan.MelvaTix.ResourceHelper;
 
-namespace FenviVan
+namespace o
 {
     /// <summary>
     /// Esta clase se encarga de modelar la base de datos con la información
     /// sobre perfiles en formato XML donde residen
     /// </summary>
-    partial class SectionalSteelDatabase
+    partial class ac
     {
-        private XmlDocument mXmlDatabase;
-        private XmlNode mRootNode;
 
         private void  CreateInMemoryStructure()
         {
-            XmlNode series= mXmlDatabase.CreateElement("Table");
-            AddAttribToNode(series, "series", "kHR");
-            AddAttribToNode(series, "title",ResourceHelper.GetString("strSectional_kHR"));
+            XmlNode series= mDocument.CreateElement("Table");
+            AddAttribute(series, "series", "kHR");
+            AddAttribute(series, "title",ResourceHelper.GetString("strSectional_kHR"));
 
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            AddCyteType(series, "");
-            mRootNode.AppendChild(series);      
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            AddRow(series, "");
+            mRoot.AppendChild(series);      
         }
 
         /// <summary>
@@ -129,7 +128,7 @@ namespace FenviVan
                 string XPath = "";
                 XPath = "/Stuctural-Steel-Sections/Table[@series=" + ToXPathLiteral(series) + "]";
                 XPath += "/Type[@size=" + ToXPathLiteral(size) + "]";
-                XmlNodeList res = mXmlDatabase.SelectNodes(XPath);
+                XmlNodeList res = mDocument.SelectNodes(XPath);
 
                 if(res.Count < 1)
                 {
@@ -165,7 +164,7 @@ namespace FenviVan
         /// </summary>
         public XmlDocument XmlTable
         {
-            get { return mXmlDatabase; }
+            get { return mDocument; }
         }
     }
 }

@@ -854,7 +854,7 @@ namespace A {
                     node2.atf(cell.Points[1]);
                     node3.atf(cell.Points[2]);
                     node4.atf(cell.Points[3]);
-                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.INTERSECTION, cellPolygon, polygon);
+                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, cellPolygon, polygon);
 
                     // A null clip result means the cell lies outside the polygon and gets no
                     // element.
@@ -1585,7 +1585,7 @@ namespace A {
                     node2.atf(cell.Points[1]);
                     node3.atf(cell.Points[2]);
                     node4.atf(cell.Points[3]);
-                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.INTERSECTION, cellPolygon, polygon);
+                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, cellPolygon, polygon);
                     if (clipped == null || clipped.Count <= 0) {
                         continue;
                     }
@@ -1675,7 +1675,7 @@ namespace A {
 
                 AssignNeighbours(openElements);
             } catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Report);
+                Logging.Log(this, e.StackTrace, LoggingType.Error);
             }
         }
 
@@ -1865,7 +1865,7 @@ namespace A {
 
                 return totalShift;
             } catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Report);
+                Logging.Log(this, e.StackTrace, LoggingType.Error);
                 return 0.0;
             }
         }

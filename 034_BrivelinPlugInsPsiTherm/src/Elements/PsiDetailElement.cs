@@ -314,7 +314,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				Filled2DProperties fillProps = (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(SuperElementPoly), 0, typeof(Filled2DProperties));
 				if (fillProps == null)
 				{
-					fillProps = new Filled2DProperties(typeof(SuperElementPoly), 0, Filled2DType.Polygon);
+					fillProps = new Filled2DProperties(typeof(SuperElementPoly), 0, Filled2DType.Poly);
 				}
 				SuperElementBaseProperties superProps = (SuperElementBaseProperties)Application.BaseProps.FindBaseProperties(typeof(SuperElementPoly), 0, typeof(SuperElementBaseProperties));
 				if (superProps == null)
@@ -403,7 +403,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					break;
 				}
 				int typeIndex = (int)boundaryType;
-				Filled2DProperties fillProps = new Filled2DProperties(typeof(BoundaryElement), (int)boundaryType, Filled2DType.Polygon);
+				Filled2DProperties fillProps = new Filled2DProperties(typeof(BoundaryElement), (int)boundaryType, Filled2DType.Poly);
 				BoundaryPropertries boundProps = new BoundaryPropertries(typeof(BoundaryElement), typeIndex, boundaryType);
 				boundProps.Data.color = color;
 				boundProps.Data.name2 = text;
@@ -505,7 +505,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				Filled2DProperties fillProps = (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(PsiPrintBoxElement), 0, typeof(Filled2DProperties));
 				if (fillProps == null)
 				{
-					fillProps = new Filled2DProperties(typeof(PsiPrintBoxElement), 0, Filled2DType.Polygon);
+					fillProps = new Filled2DProperties(typeof(PsiPrintBoxElement), 0, Filled2DType.Poly);
 				}
 				PsiPrintBoxElement psiPrintBoxElement = new PsiPrintBoxElement(Document, true, topLeft, bottomLeft, bottomRight, topRight, fillProps);
 				lastCreatedObject = psiPrintBoxElement;
@@ -690,9 +690,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			case BaseObjectEventDescription.Rotated:
 			case BaseObjectEventDescription.Scaled:
 			case BaseObjectEventDescription.Mirrored:
-			case BaseObjectEventDescription.Stretched:
-			case BaseObjectEventDescription.PropertiesChanged:
-			case BaseObjectEventDescription.Replaced:
+			case BaseObjectEventDescription.Reshaped:
+			case BaseObjectEventDescription.ObjectChanged:
+			case BaseObjectEventDescription.ObjectChanged:
 			{
 				// Children of this detail rebuild only when the counter in Data is missing or
 				// below 2, so a batch notification rebuilds once.
@@ -723,7 +723,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				break;
 			}
 			// An undo rebuilds only when a result plot exists.
-			case BaseObjectEventDescription.Undone:
+			case BaseObjectEventDescription.ObjectUndoChanged:
 				if (Equals(GetParent(eventArgs.Sender)) && femPlot != null)
 				{
 					ClearCache();
@@ -822,7 +822,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				}
 				else
 				{
-					FillProps.FillProps.FillStyle = FillStyle.NoFill;
+					FillProps.FillProps.FillStyle = FillStyle.Empty;
 					FillProps.LineProps.PenStyle = PenStyle.DashDot;
 					FillProps.LineProps.LineColor = Color.LightGray;
 					viewMan.InsertPoly3(this, poly, FillProps.LineProps, FillProps.FillProps, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Snappable);

@@ -306,7 +306,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
         #region Methods for ICyDialogPageProvider
@@ -343,7 +343,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }
@@ -361,7 +361,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }

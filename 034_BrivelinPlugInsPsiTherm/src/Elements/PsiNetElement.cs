@@ -135,7 +135,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // An undo entry is recorded, and the element is then removed from and re-inserted
                 // into the view manager, so the views get rebuilt.
-                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
+                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed, this, ResourceHelper.GetString("undopsimod"));
             }
 
             //infos zum ElementCollectionElement neu aufbauen
@@ -154,7 +154,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             // create undo info on the object itself
             if (createUndoEntry)
             {
-                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modified, this, ResourceHelper.GetString("undopsimod"));
+                bool bOk = this.Document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed, this, ResourceHelper.GetString("undopsimod"));
             }
 
             //infos zum ElementCollectionElement neu aufbauen
@@ -222,7 +222,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                         propsPsi.fillColorTrans = 1.0;
                         propsPsi.drawIsotherms = false;
 
-                        V2DPsiTherm psiElement = new V2DPsiTherm(femPlot, propsPsi, V2DObjectBehaviorFlags.SnapPoints);
+                        V2DPsiTherm psiElement = new V2DPsiTherm(femPlot, propsPsi, V2DObjectBehaviorFlags.Snapable);
                         viewMan.InsertV2DObject(this, psiElement);
                     }
                 }
@@ -231,7 +231,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // Drawing errors are logged and swallowed, so one failing mesh does not stop the
                 // view from being built.
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 

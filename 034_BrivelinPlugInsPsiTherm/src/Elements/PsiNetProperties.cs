@@ -121,7 +121,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -158,7 +158,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }
@@ -176,7 +176,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }

@@ -197,7 +197,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.both);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -262,7 +262,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             // base name.
             switch (nameCase)
             {
-            case TypeNameCase.Single:
+            case TypeNameCase.Singular:
             {
                 return ResourceHelper.GetString("printbox_s");
             }
@@ -344,7 +344,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             catch (System.Exception ex)
             {
                 // Errors are logged without an owning object and are not passed on.
-                Logging.Log( null, ex.StackTrace, LoggingType.both);
+                Logging.Log( null, ex.StackTrace, LoggingType.Error);
             }
 
         }

@@ -124,11 +124,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                 return true;
 
             //is movable
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Moved))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Move))
                 return true;
 
             //deny rotating, mirroring and transforming
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Rotated | Modifications.Mirrored | Modifications.Transformed))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Rotated | Modifications.Mirror | Modifications.Transform))
                 return false;
 
             // Any modification not listed above is allowed.
@@ -197,7 +197,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // The stack trace is logged without an owning object, and the resize itself is not
                 // rolled back.
-                Logging.Log(null, Exc.StackTrace, LoggingType.FATAL);
+                Logging.Log(null, Exc.StackTrace, LoggingType.Fatal);
             }
         }
 
@@ -214,7 +214,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         public override void Rotate(Vector3 center, Vector3 axis, double angle, bool createUndoEntry)
         {
             if (createUndoEntry)
-                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transform,
+                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transformed,
                                                          this,
                                                          ResourceHelper.GetString("DPUValueSectionEdit.UValueSectionHandle.Caption"));
 
@@ -235,7 +235,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         {
             //undo alle entries
             if (createUndoEntry)
-                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transform,
+                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transformed,
                                                          this,
                                                          ResourceHelper.GetString("DPUValueSectionEdit.UValueSectionHandle.Caption"));
 
@@ -387,7 +387,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (Exception Exc)
             {
-                Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
+                Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
             }
         }
 
@@ -417,7 +417,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (Exception Exc)
             {
-                Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
+                Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
                 // poly is set to null on failure. Insert2DRep and ResizeData both check it before
                 // use.
                 poly = null;
@@ -764,7 +764,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                         }
                         catch (Exception Exc)
                         {
-                            Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
+                            Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
                         }
                     }
                 } //End Free = false
@@ -947,7 +947,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // Any error in the calculation is logged and reported as false. Changes already
                 // made to desProps are kept.
-                Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
+                Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
                 return false;
             }
         }

@@ -271,7 +271,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraLabel51 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel52 = new Infragistics.Win.Misc.UltraLabel();
             this.toolTip1 = new System.Windows.Forms.ToolTip(this.components);
-            this.listLabel1 = new evrilix.Reporting.ListLabel(this.components);
+            this.listLabel1 = new evrilix.ListLabel14.ListLabel(this.components);
             this.toolTip2 = new System.Windows.Forms.ToolTip(this.components);
             this.ultraPanel1.ClientArea.SuspendLayout();
             this.ultraPanel1.SuspendLayout();
@@ -468,7 +468,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor1.MaxValue = 10d;
             this.numericEditor1.Name = A.ZT.L(46125);
             this.numericEditor1.Value = 1d;
-            this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             this.numericEditor1.ValueChanged += new System.EventHandler(this.numericEditor1_ValueChanged);
             // 
             // checkBox1
@@ -486,7 +486,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor2.MaxValue = 10000d;
             this.numericEditor2.Name = A.ZT.L(46189);
             this.numericEditor2.Value = 1d;
-            this.numericEditor2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             this.numericEditor2.ValueChanged += new System.EventHandler(this.numericEditor2_ValueChanged);
             this.numericEditor2.Enter += new System.EventHandler(this.numericEditor2_Enter);
             this.numericEditor2.Leave += new System.EventHandler(this.numericEditor2_Leave);
@@ -850,7 +850,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor9.MinValue = -10000d;
             this.numericEditor9.Name = A.ZT.L(47522);
             this.numericEditor9.Value = 1d;
-            this.numericEditor9.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor9.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             this.numericEditor9.ValueChanged += new System.EventHandler(this.value_ValueChanged);
             // 
             // ultraLabel15
@@ -870,7 +870,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor10.MinValue = -10000d;
             this.numericEditor10.Name = A.ZT.L(47566);
             this.numericEditor10.Value = 1d;
-            this.numericEditor10.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor10.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             this.numericEditor10.ValueChanged += new System.EventHandler(this.value_ValueChanged);
             // 
             // ultraLabel16
@@ -946,7 +946,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor11.MaxValue = 10d;
             this.numericEditor11.Name = A.ZT.L(47839);
             this.numericEditor11.Value = 1d;
-            this.numericEditor11.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor11.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             this.numericEditor11.ValueChanged += new System.EventHandler(this.numericEditor11_ValueChanged);
             // 
             // ultraLabel17
@@ -965,7 +965,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor12.MaxValue = 10d;
             this.numericEditor12.Name = A.ZT.L(47911);
             this.numericEditor12.Value = 1d;
-            this.numericEditor12.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor12.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             this.numericEditor12.ValueChanged += new System.EventHandler(this.numericEditor11_ValueChanged);
             // 
             // ultraLabel18
@@ -1747,7 +1747,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor21.MaxValue = 10000d;
             this.numericEditor21.Name = A.ZT.L(51613);
             this.numericEditor21.Value = 1d;
-            this.numericEditor21.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor21.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // ultraGroupBox9
             // 
@@ -1967,7 +1967,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor23.MaxValue = 10d;
             this.numericEditor23.Name = A.ZT.L(52633);
             this.numericEditor23.Value = 1d;
-            this.numericEditor23.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+            this.numericEditor23.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // ultraLabel50
             // 
@@ -2443,7 +2443,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// Delay-load binding with no preset project or printer stream. GenericMaximumRecordCount
         /// of -1 is passed to the component as set here.
         /// </summary>
-        private evrilix.Reporting.ListLabel listLabel1;
+        private evrilix.ListLabel14.ListLabel listLabel1;
         private System.Windows.Forms.ToolTip toolTip2;
     }
 }

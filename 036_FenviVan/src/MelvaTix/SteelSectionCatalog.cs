@@ -1,15 +1,16 @@
 using System.Xml;
+using FenviVan.MelvaTix;
 
-namespace FenviVan.MelvaTix
+namespace o
 {
 	/// <summary>
 	/// Steel sectional catalog representation
 	/// </summary>
-	internal partial class SteelSectionCatalog
+	internal partial class ac
 	{
 		private void AddHalfHeaTable()	// 1/2 HEA
 		{
-			XmlNode node = this.de.CreateElement("Table");
+			XmlNode node = this.mDocument.CreateElement("Table");
 			AddAttribute(node, "series","1/2 HEA");
 			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_halfHEA"));
 			AddRow(node, "");
@@ -32,11 +33,11 @@ namespace FenviVan.MelvaTix
 			AddRow(node, "");
 			AddRow(node, "");
 			AddRow(node, "");
-			this.df.AppendChild(node);
+			this.mRoot.AppendChild(node);
 		}
 		private void AddHalfHebTable()	// 1/2 HEB
 		{
-			XmlNode node = this.de.CreateElement("Table");
+			XmlNode node = this.mDocument.CreateElement("Table");
 			AddAttribute(node, "series","1/2 HEB");
 			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_halfHEB"));
 			AddRow(node, "");
@@ -59,11 +60,11 @@ namespace FenviVan.MelvaTix
 			AddRow(node, "");
 			AddRow(node, "");
 			AddRow(node, "");
-			this.df.AppendChild(node);
+			this.mRoot.AppendChild(node);
 		}
 		private void AddHalfHemTable()	// 1/2 HEM
 		{
-			XmlNode node = this.de.CreateElement("Table");
+			XmlNode node = this.mDocument.CreateElement("Table");
 			AddAttribute(node, "series","1/2 HEM");
 			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_halfHEM"));
 			AddRow(node, "");
@@ -86,11 +87,11 @@ namespace FenviVan.MelvaTix
 			AddRow(node, "");
 			AddRow(node, "");
 			AddRow(node, "");
-			this.df.AppendChild(node);
+			this.mRoot.AppendChild(node);
 		}
 		private void AddUTable()	// U
 		{
-			XmlNode node = this.de.CreateElement("Table");
+			XmlNode node = this.mDocument.CreateElement("Table");
 			AddAttribute(node, "series","U");
 			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_U"));
 			AddRow(node, "");
@@ -117,11 +118,11 @@ namespace FenviVan.MelvaTix
 			AddRow(node, "");
 			AddRow(node, "");
 			AddRow(node, "");
-			this.df.AppendChild(node);
+			this.mRoot.AppendChild(node);
 		}
 		private void AddTTable()	// T
 		{
-			XmlNode node = this.de.CreateElement("Table");
+			XmlNode node = this.mDocument.CreateElement("Table");
 			AddAttribute(node, "series","T");
 			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_T"));
 			AddRow(node, "");
@@ -134,11 +135,11 @@ namespace FenviVan.MelvaTix
 			AddRow(node, "");
 			AddRow(node, "");
 			AddRow(node, "");
-			this.df.AppendChild(node);
+			this.mRoot.AppendChild(node);
 		}
 		private void AddZTable()	// Z
 		{
-			XmlNode node = this.de.CreateElement("Table");
+			XmlNode node = this.mDocument.CreateElement("Table");
 			AddAttribute(node, "series","Z");
 			AddAttribute(node, "title", ResourceHelper.GetString("strSectional_Z"));
 			AddRow(node, "");
@@ -150,7 +151,7 @@ namespace FenviVan.MelvaTix
 			AddRow(node, "");
 			AddRow(node, "");
 			AddRow(node, "");
-			this.df.AppendChild(node);
+			this.mRoot.AppendChild(node);
 		}
 	}
 }

@@ -6,11 +6,9 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
-using Torvolio.CaltaRa.JobCode;
 using Torvolio.CyMath.Geo2D;
 using FenviVan.MelvaTix.IxreTia.SectionPair;
 using Torvolio.CyRoof;
-using Torvolio.CyVisu2d;
 
 namespace ab
 {

@@ -2,8 +2,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
 using Torvolio.CyRoof;
-using Torvolio.CyNcStruct.Machine;
-using Torvolio.CaltaRa.JobCode;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.PrilaZo;
@@ -13,9 +11,6 @@ using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.IxreTia.SectionPair;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyNcStruct.ExportUtil;
-using Torvolio.CaltaRa.JobCode.SectionPair;
-using Torvolio.CyVisu2d;
 
 namespace ab {
 	/// <summary>

@@ -5,6 +5,7 @@ using System.Globalization;
 using System.Xml;
 using Torvolio.CyNcStruct;
 using FenviVan.MelvaTix;
+using ResourceHelper = FenviVan.MelvaTix.ResourceHelper;
 namespace o
 {
     //------------------------------------------------------
@@ -38,19 +39,19 @@ namespace o
             dt();
             du();
             dv();
-            dw();
-            dx();
-            dy();
-            dz();
-            ea();
-            eb();
-            ec();
-            ed();
+            AddHalfHeaTable();
+            AddHalfHebTable();
+            AddHalfHemTable();
+            AddUTable();
+            AddTTable();
+            AddZTable();
+            ReadCatalogSECSS2();
+            ReadCatalogSECPE();
             ee();
             ef();
-            eg();
+            AppendKhqSectionTable();
             eh();
-            ei();
+            CreateInMemoryStructure();
         }
         //------------------------------------------------------
         double ParseDouble(string a)

@@ -20,6 +20,7 @@ namespace Torvolio.CyCore.Grids
 		private double[] distanceX;
 		private double[] distanceY;
 		private double grossWidth;
+		private double grossHeight;
 		private Poly2ExList surfaces;
 		private int materialId;
 		private bool ignoreOpenings;
@@ -41,6 +42,7 @@ namespace Torvolio.CyCore.Grids
 			this.distanceX = CopyDistances(distanceX);
 			this.distanceY = CopyDistances(distanceY);
 			this.grossWidth = width;
+			this.grossHeight = height;
 			this.surfaces = new Poly2ExList();
 		}
 
@@ -50,6 +52,7 @@ namespace Torvolio.CyCore.Grids
 			this.distanceX = CopyDistances(source.distanceX);
 			this.distanceY = CopyDistances(source.distanceY);
 			this.grossWidth = source.grossWidth;
+			this.grossHeight = source.grossHeight;
 			this.surfaces = new Poly2ExList();
 			foreach (Poly2Ex surface in source.surfaces)
 			{
@@ -66,6 +69,7 @@ namespace Torvolio.CyCore.Grids
 			this.distanceX = (double[])info.GetValue("DistanceX", typeof(double[]));
 			this.distanceY = (double[])info.GetValue("DistanceY", typeof(double[]));
 			this.grossWidth = info.GetDouble("GrossWidth");
+			this.grossHeight = info.GetDouble("GrossHeight");
 			this.surfaces = (Poly2ExList)info.GetValue("Surfaces", typeof(Poly2ExList)) ?? new Poly2ExList();
 			this.materialId = info.GetInt32("MaterialId");
 			this.ignoreOpenings = info.GetBoolean("IgnoreOpenings");
@@ -107,6 +111,15 @@ namespace Torvolio.CyCore.Grids
 		{
 			get { return this.grossWidth; }
 			set { this.grossWidth = value; }
+		}
+
+		/// <summary>
+		/// The height of the field with its distances.
+		/// </summary>
+		public double GrossHeight
+		{
+			get { return this.grossHeight; }
+			set { this.grossHeight = value; }
 		}
 
 		/// <summary>
@@ -183,6 +196,18 @@ namespace Torvolio.CyCore.Grids
 		}
 
 		/// <summary>
+		/// Gives the field its new size and the distances to its neighbours: those of its row
+		/// (bottom, top) and of its column (left, right).
+		/// </summary>
+		public void UpdateFieldPoly(double width, double height, double[] rowDistances, double[] columnDistances)
+		{
+			this.Width = width;
+			this.Height = height;
+			this.distanceY = CopyDistances(rowDistances);
+			this.distanceX = CopyDistances(columnDistances);
+		}
+
+		/// <summary>
 		/// Copies the values of this field to the destination.
 		/// </summary>
 		public virtual void CopyValuesTo(GridField destination)
@@ -199,6 +224,7 @@ namespace Torvolio.CyCore.Grids
 			destination.distanceX = CopyDistances(this.distanceX);
 			destination.distanceY = CopyDistances(this.distanceY);
 			destination.grossWidth = this.grossWidth;
+			destination.grossHeight = this.grossHeight;
 			destination.surfaces = new Poly2ExList();
 			foreach (Poly2Ex surface in this.surfaces)
 			{
@@ -240,6 +266,7 @@ namespace Torvolio.CyCore.Grids
 			info.AddValue("DistanceX", this.distanceX);
 			info.AddValue("DistanceY", this.distanceY);
 			info.AddValue("GrossWidth", this.grossWidth);
+			info.AddValue("GrossHeight", this.grossHeight);
 			info.AddValue("Surfaces", this.surfaces);
 			info.AddValue("MaterialId", this.materialId);
 			info.AddValue("IgnoreOpenings", this.ignoreOpenings);

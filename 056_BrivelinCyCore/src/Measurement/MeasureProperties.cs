@@ -32,6 +32,8 @@ namespace Torvolio.CyCore.Measurement
 		private int decimalPlaces;
 		private bool roundLastPlace05;
 		private bool showMeasureUnit;
+		private bool useGlobalUnit = true;
+		private byte measureUnit;
 
 		/// <summary>
 		/// The changed characters of the text last written by <see cref="GetFormatedText"/> (the
@@ -60,6 +62,10 @@ namespace Torvolio.CyCore.Measurement
 			this.sectionGuideLineProps = new LineProperties();
 			this.heightFillProps = new FillProperties(FillStyle.Solid, Color.Black);
 			this.decimalPlaces = 2;
+			if (GlobalConfig.Units != null && GlobalConfig.Units.Length > 1)
+			{
+				this.measureUnit = GlobalConfig.Units[1].DefaultDescription.ID;
+			}
 		}
 
 		public MeasureProperties(MeasureProperties source)
@@ -85,6 +91,8 @@ namespace Torvolio.CyCore.Measurement
 			this.decimalPlaces = info.GetInt32("DecimalPlaces");
 			this.roundLastPlace05 = info.GetBoolean("RoundLastPlace05");
 			this.showMeasureUnit = info.GetBoolean("ShowMeasureUnit");
+			this.useGlobalUnit = info.GetBoolean("UseGlobalUnit");
+			this.measureUnit = info.GetByte("MeasureUnit");
 		}
 
 		#region properties
@@ -201,6 +209,26 @@ namespace Torvolio.CyCore.Measurement
 		}
 
 		/// <summary>
+		/// Whether the values are written in the length unit of the settings; otherwise in
+		/// <see cref="MeasureUnit"/>.
+		/// </summary>
+		public bool UseGlobalUnit
+		{
+			get { return this.useGlobalUnit; }
+			set { this.useGlobalUnit = value; }
+		}
+
+		/// <summary>
+		/// The ID of the length unit description (m, cm, mm...) the values are written in when
+		/// <see cref="UseGlobalUnit"/> is off.
+		/// </summary>
+		public byte MeasureUnit
+		{
+			get { return this.measureUnit; }
+			set { this.measureUnit = value; }
+		}
+
+		/// <summary>
 		/// The changed characters of the text last written by <see cref="GetFormatedText"/>; null
 		/// when it has none. The caller that takes it sets it to null.
 		/// </summary>
@@ -226,6 +254,11 @@ namespace Torvolio.CyCore.Measurement
 				Application.Settings.Unit.Units != null && Application.Settings.Unit.Units.Length > 1)
 			{
 				unit = Application.Settings.Unit.Units[1];
+			}
+			if (unit != null && !this.useGlobalUnit)
+			{
+				unit = (Unit)unit.Clone();
+				unit.SetPresentationDescription(this.measureUnit);
 			}
 
 			if (unit != null && unit.ShouldBeFormattedImperial)
@@ -291,6 +324,8 @@ namespace Torvolio.CyCore.Measurement
 			this.DecimalPlaces = category.GetValue<int>("MeasureDecimalPlaces", this.decimalPlaces);
 			this.roundLastPlace05 = category.GetValue<bool>("MeasureRoundLastPlace05", this.roundLastPlace05);
 			this.showMeasureUnit = category.GetValue<bool>("MeasureShowUnit", this.showMeasureUnit);
+			this.useGlobalUnit = category.GetValue<bool>("MeasureUseGlobalUnit", this.useGlobalUnit);
+			this.measureUnit = category.GetValue<byte>("MeasureUnit", this.measureUnit);
 			return true;
 		}
 
@@ -310,6 +345,8 @@ namespace Torvolio.CyCore.Measurement
 			category.SetValue("MeasureDecimalPlaces", this.decimalPlaces);
 			category.SetValue("MeasureRoundLastPlace05", this.roundLastPlace05);
 			category.SetValue("MeasureShowUnit", this.showMeasureUnit);
+			category.SetValue("MeasureUseGlobalUnit", this.useGlobalUnit);
+			category.SetValue("MeasureUnit", this.measureUnit);
 			return category.Configuration.PersistChanges();
 		}
 
@@ -329,6 +366,8 @@ namespace Torvolio.CyCore.Measurement
 			target.decimalPlaces = this.decimalPlaces;
 			target.roundLastPlace05 = this.roundLastPlace05;
 			target.showMeasureUnit = this.showMeasureUnit;
+			target.useGlobalUnit = this.useGlobalUnit;
+			target.measureUnit = this.measureUnit;
 		}
 
 		public override void CopyValuesTo(CyDialogData destination)
@@ -368,6 +407,8 @@ namespace Torvolio.CyCore.Measurement
 			info.AddValue("DecimalPlaces", this.decimalPlaces);
 			info.AddValue("RoundLastPlace05", this.roundLastPlace05);
 			info.AddValue("ShowMeasureUnit", this.showMeasureUnit);
+			info.AddValue("UseGlobalUnit", this.useGlobalUnit);
+			info.AddValue("MeasureUnit", this.measureUnit);
 		}
 	}
 }

@@ -3,7 +3,8 @@ using System;
 namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
-	/// How a 2D view object behaves: visible, selectable, snapable...
+	/// How a 2D view object behaves: visible, selectable, snapable... The other names callers use for being
+	/// selectable or snapable stand for those flags.
 	/// </summary>
 	[Flags]
 	public enum V2DObjectBehaviorFlags : long
@@ -25,7 +26,7 @@ namespace Torvolio.CyCore.V2D
 		AddToTopView = 1L << 13,
 		Angulable = 1L << 14,
 		CAN_MOVE = 1L << 15,
-		CanBeSelected = 1L << 16,
+		CanBeSelected = Selectable,
 		CantMove = 1L << 17,
 		CantRotPtM = 1L << 18,
 		ComputeClosestPoint = 1L << 19,
@@ -42,7 +43,7 @@ namespace Torvolio.CyCore.V2D
 		IgnoreInsertion = 1L << 30,
 		IsEnabled = 1L << 31,
 		IsRender = 1L << 32,
-		IsSelectable = 1L << 33,
+		IsSelectable = Selectable,
 		LayerChangable = 1L << 34,
 		Measureable = 1L << 35,
 		Modifiable = 1L << 36,
@@ -62,22 +63,22 @@ namespace Torvolio.CyCore.V2D
 		ReshapeHandlesVisible = 1L << 50,
 		STATIC = 1L << 51,
 		ScaleDisabled = 1L << 52,
-		SelectAllowed = 1L << 53,
+		SelectAllowed = Selectable,
 		SelectByHatch = 1L << 54,
 		SelectableByDrawingLayer = 1L << 55,
-		SelectableObject = 1L << 56,
+		SelectableObject = Selectable,
 		Shadow = 1L << 57,
 		ShowBorder = 1L << 58,
 		SmoothScaling = 1L << 59,
-		SnapAllowed = 1L << 60,
-		Snappable = 1L << 61,
+		SnapAllowed = Snapable,
+		Snappable = Snapable,
 		Thickenable = 1L << 62,
 		UserEditable = 1L << 63,
-		VertexHandlesVisible = 1L << 64,
-		VisibleChangable = 1L << 65,
-		VisibleInLinework = 1L << 66,
-		VisisbleInFill = 1L << 67,
-		XY = 1L << 68,
+		VertexHandlesVisible = 1L << 16,
+		VisibleChangable = 1L << 33,
+		VisibleInLinework = 1L << 53,
+		VisisbleInFill = 1L << 56,
+		XY = 1L << 60,
 		All = ~None,
 		Default = Visible | Selectable | Snapable,
 		DefaultFlags = Default,

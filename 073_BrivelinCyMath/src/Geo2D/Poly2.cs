@@ -1175,6 +1175,22 @@ namespace Torvolio.CyMath.Geo2D
     }
 
     /// <summary>
+    /// Checks if any of the points of the given polygon is inside of this; the flags tell whether
+    /// a point on a vertex or on an edge of this counts as inside (see IsPointInside).
+    /// </summary>
+    public bool IsAnyPointInside(Poly2 poly, bool polyPointsAreInside, bool pointsOnLineSegmentsAreInside)
+    {
+      if (poly == null)
+        return false;
+
+      foreach (Vector2 point in poly.points)
+        if (this.IsPointInside(point, polyPointsAreInside, pointsOnLineSegmentsAreInside))
+          return true;
+
+      return false;
+    }
+
+    /// <summary>
     /// Checks if this polygon is inside the given polygon,
     /// </summary>
     public bool IsInside(Poly2 poly)

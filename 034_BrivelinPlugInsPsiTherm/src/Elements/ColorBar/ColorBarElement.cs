@@ -122,8 +122,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 		public override Boolean IsMutableBy( Modifications modification )
 		{
-			if (modification.AnyFlagsSet(Modifications.MODIFICATION_ROTATED|
-											Modifications.TRANSFORMED|
+			if (modification.AnyFlagsSet(Modifications.Rotate|
+											Modifications.Transform|
 											Modifications.TRANSFORMED_2D|
 											Modifications.TRANSFORMED_3D|
 											Modifications.REFERENCE_OBJECTS_MODIFIED))
@@ -196,10 +196,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 					LineProperties lineProps = new LineProperties();
 					lineProps.LineColor = System.Drawing.Color.Empty;
-					lineProps.LineStyle = LineStyle.Default;
+					lineProps.LineStyle = LineStyle.Solid;
 					lineProps.FillProperties = new FillProperties();
 					lineProps.FillProperties.FillColor = bandColor;
-					lineProps.FillProperties.FillStyle = FillStyle.Fill;
+					lineProps.FillProperties.FillStyle = FillStyle.Solid;
 
 					V2DPolygon polygon = new V2DPolygon(band, lineProps.FillProperties, lineProps, V2DObjectBehaviorFlags.Selectable|V2DObjectBehaviorFlags.AdaptColor);
 					flowObjects.Add( polygon);
@@ -250,10 +250,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 				LineProperties lineProps = new LineProperties();
 				lineProps.LineColor = System.Drawing.Color.Empty;
-				lineProps.LineStyle = LineStyle.Default;
+				lineProps.LineStyle = LineStyle.Solid;
 				lineProps.FillProperties = new FillProperties();
 				lineProps.FillProperties.FillColor = bandColor;
-				lineProps.FillProperties.FillStyle = FillStyle.Fill;
+				lineProps.FillProperties.FillStyle = FillStyle.Solid;
 
 				V2DPolygon polygon = new V2DPolygon(band, lineProps.FillProperties, lineProps, V2DObjectBehaviorFlags.Selectable|V2DObjectBehaviorFlags.AdaptColor);
 				objects.Add( polygon);
@@ -272,7 +272,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 			LineProperties lineProps = new LineProperties();
 			lineProps.FillProperties = new FillProperties();
-			lineProps.FillProperties.FillStyle = FillStyle.Clear;
+			lineProps.FillProperties.FillStyle = FillStyle.Empty;
 
 			V2DPolygon polygon = new V2DPolygon(frame, lineProps.FillProperties, lineProps, V2DObjectBehaviorFlags.Selectable|V2DObjectBehaviorFlags.AdaptColor);
 			viewMan.InsertV2DObject( this, polygon );
@@ -342,12 +342,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 				if (alignLeft != 0)
 				{
 					textProps.TextData.HAlign = HAlignment.Left;
-					textProps.TextData.VAlign = VAlignment.Base;
+					textProps.TextData.VAlign = VAlignment.Bottom;
 				}
 				else
 				{
 					textProps.TextData.HAlign = HAlignment.Right;
-					textProps.TextData.VAlign = VAlignment.Base;
+					textProps.TextData.VAlign = VAlignment.Bottom;
 				}
 				textProps.TextData.Scaled = true;
 				double textHeight = props.TextHeight;

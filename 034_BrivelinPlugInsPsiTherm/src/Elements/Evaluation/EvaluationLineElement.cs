@@ -134,9 +134,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		{
 			switch (eventArgs.Description)
 			{
-				case BaseObjectEventDescription.ColorChanged :
+				case BaseObjectEventDescription.ObjectChanged :
 					break;
-				case BaseObjectEventDescription.FillColorChanged :
+				case BaseObjectEventDescription.ObjectChanged :
 					break;
 				case BaseObjectEventDescription.ObjectDeleted :
 					break;
@@ -219,7 +219,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		public override void Rotate(Vector3 center, Vector3 axis, double angle, bool createUndoEntry)
 		{
 			if (createUndoEntry)
-				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Element, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
+				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Changed, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
 
 			// The element is taken out of the views before its points change and inserted again
 			// afterwards, so the views rebuild its drawing.
@@ -235,7 +235,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
 		{
 			if (createUndoEntry)
-				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Element, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
+				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Changed, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
 
 			Matrix4 mir = new Matrix4 ();
 			mir.InitMirrored (center, axis);
@@ -664,7 +664,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					LineProperties lp		= new LineProperties();
 					lp.Width				= 0.18f;
 					lp.LineColor			= Color.Gray;
-					lp.LineStyle			= LineStyle.Simple;
+					lp.LineStyle			= LineStyle.Solid;
 					lp.FillProperties		= new FillProperties();
 					lp.FillProperties.FillColor = evColor;
 					lp.FillProperties.FillStyle = FillStyle.Solid;
@@ -725,7 +725,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 					LineProperties lp2			= new LineProperties();
 					lp2.LineColor				= Color.Empty;
-					lp2.LineStyle				= LineStyle.None;
+					lp2.LineStyle				= LineStyle.Empty;
 					lp2.FillProperties			= new FillProperties();
 					lp2.FillProperties.FillColor = evColor;
 					lp2.FillProperties.FillStyle = FillStyle.Solid;
@@ -758,10 +758,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					LineProperties	lpb				= new LineProperties();
 					lpb.Width						= 0.18f;
 					lpb.LineColor					= Color.Black;
-					lpb.LineStyle					= LineStyle.Simple;
+					lpb.LineStyle					= LineStyle.Solid;
 					lpb.FillProperties				= new FillProperties();
 					lpb.FillProperties.FillColor	= Color.Empty;
-					lpb.FillProperties.FillStyle	= FillStyle.None;
+					lpb.FillProperties.FillStyle	= FillStyle.Empty;
 
 					V2DPolygon pSide				= new V2DPolygon(p2, lpb.FillProperties, lpb, V2DObjectBehaviorFlags.CantMove | V2DObjectBehaviorFlags.CantRotPtM);
 
@@ -806,7 +806,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					LineProperties	lp1				= new LineProperties();
 					lp1.Width						= 0.18f;
 					lp1.LineColor					= Color.Black;
-					lp1.LineStyle					= LineStyle.Simple;
+					lp1.LineStyle					= LineStyle.Solid;
 					lp1.FillProperties				= new FillProperties();
 					lp1.FillProperties.FillColor	= evColor;
 					lp1.FillProperties.FillStyle	= FillStyle.Solid;
@@ -830,7 +830,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 				LineProperties	lsb					= new LineProperties();
 				lsb.Width							= 0.13f;
 				lsb.LineColor						= Color.Black;
-				lsb.LineStyle						= LineStyle.Simple;
+				lsb.LineStyle						= LineStyle.Solid;
 				lsb.FillProperties					= new FillProperties();
 				lsb.FillProperties.FillColor		= Color.White;
 				lsb.FillProperties.FillStyle		= FillStyle.Solid;

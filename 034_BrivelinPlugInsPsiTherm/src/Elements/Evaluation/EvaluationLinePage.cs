@@ -109,16 +109,16 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			{
 				if (updatingDialogData)
 				{
-					return UpdateDialogDataResult.None;
+					return UpdateDialogDataResult.NoOperation;
 				}
 
 				EvaluationLineProperties evaluationLineProperties = Data as EvaluationLineProperties;
 				if (null == evaluationLineProperties)
 				{
-					return UpdateDialogDataResult.NothingChanged;
+					return UpdateDialogDataResult.NoOperation;
 				}
 
-				UpdateDialogDataResult result = UpdateDialogDataResult.None;
+				UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
 
 				updatingDialogData = true;
 				if (!updateDialogData)
@@ -173,7 +173,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					numericEditor7.Value = evaluationLineProperties.TextHeight2;
 					numericEditor5.Value = evaluationLineProperties.TextHeight3;
 
-					result = UpdateDialogDataResult.DialogOnlyChanged;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 				else
 				{
@@ -208,7 +208,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					evaluationLineProperties.TextHeight3 = numericEditor5.Value;
 
 
-					result = UpdateDialogDataResult.DataChanged;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 
 
@@ -219,7 +219,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			catch (Exception ex)
 			{
 				Logging.Log(this, ex.StackTrace, LoggingType.System);
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			}
 		}
 
@@ -434,7 +434,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor5.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor5.TabIndex = 34;
 			this.numericEditor5.Value = 1;
-			this.numericEditor5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// lblfhoehemaxhoRr
 			// 
@@ -461,7 +461,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor7.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor7.TabIndex = 32;
 			this.numericEditor7.Value = 1;
-			this.numericEditor7.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor7.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// lblfhoehemaxhoRl
 			// 
@@ -488,7 +488,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor8.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor8.TabIndex = 21;
 			this.numericEditor8.Value = 1;
-			this.numericEditor8.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor8.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// textEditSectionText
 			// 
@@ -668,7 +668,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor1.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor1.TabIndex = 34;
 			this.numericEditor1.Value = 1;
-			this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// ultraToolTipManager1
 			// 
@@ -852,7 +852,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			this.numericEditor4.Size = new System.Drawing.Size(177, 32);
 			this.numericEditor4.TabIndex = 36;
 			this.numericEditor4.Value = 1;
-			this.numericEditor4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
+			this.numericEditor4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// lblFullAmplitude
 			// 

@@ -24,7 +24,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		internal Torvolio.CyMath.Geo2D.Poly2 smallBoarder = new Poly2();
 
 		public ToolEvaluationLine(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText)
-			: base(doc, foil, undoText)
+			: base(doc, foil, undoText, null, ExclusiveMode.Exclusive, PolyType.Polyline)
 		{
 			// Points are allowed outside the working plane.
 			this.restrictToWorkingPlane = false;
@@ -36,7 +36,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 				evaProps = new EvaluationLineProperties(typeof(EvaluationLineElement), 0);
 			}
 
-			cursor = new CursorStandard(CursorStandard.CursorType.Crosshair);
+			cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
 		}
 
 		#region Overridden methods and properties
@@ -104,7 +104,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					// sample, so the tool keeps waiting.
 					if (detail == null)
 					{
-						return Result.NotFinished;
+						return Result.GoOn;
 					}
 
 					Vector2 p1 = new Vector2(Poly.Points[0]);
@@ -114,14 +114,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 					smallBoarder = EvaluationLineElement.GetScaleBorder(scalePoints, evaProps.MaxAmplitudeHeight);
 				}
-				else if (retVal == Result.NotFinished || Count == iSegments)
+				else if (retVal == Result.GoOn || Count == iSegments)
 				{
 					// Clicks that end in another view than the start discard the line and end the
 					// tool without inserting.
 					if (!this.currentViewMap.Equals(this.startViewMap))
 					{
 						Poly.Points.Clear();
-						return Result.Finished;
+						return Result.Done;
 					}
 
 					Torvolio.CyCore.BFoil foil = this.startViewMap.ViewFoil;
@@ -129,7 +129,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 					if (detail == null)
 					{
-						return Result.NotFinished;
+						return Result.GoOn;
 					}
 
 					// Numbering follows the count of existing lines on the foil, for example two
@@ -164,14 +164,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					}
 					// Clearing the points lets the tool start the next line from scratch.
 					Poly.Points.Clear();
-					retVal = Result.Finished;
+					retVal = Result.Done;
 				}
 				return retVal;
 			}
 			catch (Exception exception)
 			{
 				Torvolio.PrilaZo.Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return Result.Error;
+				return Result.GoOn;
 			}
 		}
 

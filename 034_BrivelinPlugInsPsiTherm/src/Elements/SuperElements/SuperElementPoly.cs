@@ -168,7 +168,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
     {
       BaseObjectEventDescription description = eventArgs.Description;
       if ((description == BaseObjectEventDescription.Changed) ||
-        (description == BaseObjectEventDescription.Deserialized) ||
+        (description == BaseObjectEventDescription.ObjectChanged) ||
         (description == BaseObjectEventDescription.MergedFrom))
       {
         // The parent link is made only once; later change events do nothing while a parent is set,
@@ -420,7 +420,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
         if (!(viewMan is ViewManTopView))   // Note, just for topview, not for sections !!!
           return;
       }
-      ((ViewManGeo) viewMan)?.RemoveRepresentation(this);
+      ((ViewManGeo) viewMan)?.RemoveRepresentation(this, null);
 
       // At last if this polygon is a double poly
       if (IsDoublePoly)

@@ -31,7 +31,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 		}
 		public ToolChangeMaterial(IViewMap viewMap, Document doc, BFoil foil, string undoText, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, null, exclusiveMode)
 		{
-			exclusivityMode = ExclusiveMode.None;
+			exclusivityMode = ExclusiveMode.Nestable;
 			// Only poly and rect super elements can be picked.
 			int value = this.includeTypes.Add(typeof(SuperElementPoly));
 			this.includeTypes.Add(typeof(SuperElementRect));
@@ -82,7 +82,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				// While a mouse button is held only the base handling runs; hover does not change.
 				if (e.Button != 0)
 				{
-					return Tool.Result.OK;
+					return Tool.Result.Done;
 				}
 				BaseObject objUnderCursor = this.ObjUnderCursor;
 				// The returned list is not used.
@@ -119,7 +119,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 					{
 						this.hovering = null;
 						this.UpdateCursor();
-						return Tool.Result.OK;
+						return Tool.Result.Done;
 					}
 				}
 				else
@@ -132,12 +132,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				{
 					this.UpdateCursor();
 				}
-				return Tool.Result.OK;
+				return Tool.Result.Done;
 			}
 			catch (Exception ex)
 			{
 				Logging.Log(this, ex.StackTrace, LoggingType.Error);
-				return Tool.Result.NOK;
+				return Tool.Result.GoOn;
 			}
 		}
 
@@ -229,7 +229,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			// Clicks in views whose manager is not ViewManGraphics are ignored.
 			if (!(startViewMap.ViewMan is ViewManGraphics))
 			{
-				return Tool.Result.OK;
+				return Tool.Result.Done;
 			}
 			Tool.Result baseResult = base.TransferPoint(point);
 			try
@@ -258,7 +258,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 						this.SetHighlighted(true, this.GetObjectsToHighlight());
 					}
 				}
-				return Tool.Result.OK;
+				return Tool.Result.Done;
 			}
 			catch (BaseException)
 			{
@@ -276,10 +276,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
 			Tool.Result result2;
 			// Only when the base reports FINISHED, as after Enter, is the material applied.
-			if (result == Tool.Result.FINISHED)
+			if (result == Tool.Result.Done)
 			{
 				this.ApplyMaterial();
-				result2 = Tool.Result.FINISHED;
+				result2 = Tool.Result.Done;
 			}
 			else
 			{

@@ -45,11 +45,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             PsiModuleSymbol obj = this.dragObject.Clone() as PsiModuleSymbol;
 
             if (obj == null)
-                return Result.error;
+                return Result.GoOn;
 
             CursorModule cursMod = cursor as CursorModule;
             if (cursMod == null)
-                return Result.error;
+                return Result.GoOn;
 
             bool b = document.DisableAllViewMans(ViewManEnableToggleFlags.all);
 
@@ -72,7 +72,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 // The dialog is modal; its OnTransform events update the cursor live, and
                 // cancelling inserts nothing.
                 if (dlg.ShowDialog() != DialogResult.OK)
-                    return Result.cancel;
+                    return Result.Abort;
 
                 #region apply rotation and translation
 
@@ -101,12 +101,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 cursMod.Angle = 0.0;
 
                 // Insertion and the detail reference are grouped in one additive undo entry.
-                bool newEntry = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Additive, undoText);
+                bool newEntry = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
 
                 if (startViewMap.ViewMan is ViewManTopView)
-                    document.Insert(obj, foil, Document.UndoMode.dontUndo);
+                    document.Insert(obj, foil, Document.UndoMode.None);
                 else
-                    document.InsertExclusively(obj, startViewMap, Document.UndoMode.dontUndo);
+                    document.InsertExclusively(obj, startViewMap, Document.UndoMode.None);
 
                 PsiDetailElement psiD = PsiDetailElement.Find(obj.Foil);
                 if (psiD != null)
@@ -125,7 +125,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             catch { }
             finally { if (b) document.EnableAllViewMans(true); }
 
-            return Result.redrawAllViews;
+            return Result.GoOn;
         }
 
         #region apply rotation in form
@@ -223,7 +223,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                     bool b = this.ToolConstraintStack.ConstrainPoint(this, ref curP);
                 }
 
-                this.UpdateAllViews(ViewUpdateReason.cursorMove);
+                this.UpdateAllViews(ViewUpdateReason.DrawCursor);
             }
             catch (Exception ex)
             {

@@ -81,7 +81,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             : base(doc, foil, undoText, cursor, exclusiveMode, 3)
         {
             // All other tools are disabled while this one collects its three points.
-            this.exclusivityMode = Tool.ExclusiveMode.disableAll;
+            this.exclusivityMode = Tool.ExclusiveMode.Exclusive;
             SnapDynamicReferenceLines = false;
             snapTypes.Add(typeof(SuperElementPoly));
             snapTypes.Add(typeof(SuperElementRect));
@@ -143,7 +143,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             // Only graphics views are handled; any other view just gets a redraw and the point is
             // not passed to the base tool.
             if (!(this.startViewMap.ViewMan is ViewManGraphics))
-                return Tool.Result.redrawAllViews;
+                return Tool.Result.GoOn;
             Tool.Result result = base.TransferPoint(point);
             try
             {
@@ -155,11 +155,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 {
                     m_chooseRect.Points.Clear();
                     m_chooseRect.Points.AddRange(this.Points);
-                    result = Result.redrawAllViews;
+                    result = Result.GoOn;
                     FetchHitObjects();
                     if (m_hittedEdges.Count == 0)
                     {
-                        result = Result.error;
+                        result = Result.GoOn;
                         Reset();
                     }
                     else
@@ -180,7 +180,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 if (Count == 3)
                 {
                     DoTransform();
-                    result = Result.redrawAllViews;
+                    result = Result.GoOn;
                     Reset();// Remove highlighting for selected stuff
                 }
             }
@@ -228,7 +228,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             {
                 // An error result from the base class on a non-aborted finish still applies the
                 // pending translation.
-                if (result == Result.error)
+                if (result == Result.GoOn)
                     DoTransform();
             }
 
@@ -466,12 +466,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             if (Points.Count <= 1 || m_hittedEdges == null || m_hittedEdges.Count <= 0)
                 return;
 
-            this.UpdateAllViews(ViewUpdateReason.cursorMove);
+            this.UpdateAllViews(ViewUpdateReason.DrawCursor);
 
             ExtendPsiDetailCursor diagCursor = new ExtendPsiDetailCursor(this, Points[1], folderHeight);
             cursor = diagCursor;
 
-            this.UpdateAllViews(ViewUpdateReason.cursorReplace);
+            this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
         }
 
         public void UpdateTranslation(Vector3 curPoint)

@@ -5,8 +5,6 @@ namespace FenviVan.MelvaTix.Elements
 	using Torvolio.CyMath;
 	using Torvolio.CyCore;
 	using Torvolio.CyNcStruct;
-	using Torvolio.CyNcStruct.NcBar;
-	using Torvolio.CyNcStruct.Edits;
 	using FenviVan.MelvaTix.Elements.Beams;
 	using FenviVan.MelvaTix.Elements.Common;
 

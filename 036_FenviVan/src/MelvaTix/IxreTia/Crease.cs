@@ -23,7 +23,6 @@ using Torvolio.CyGUI.Base;
 
 using Torvolio.CyRoof;
 
-using Torvolio.CaltaRa.ProgCtrl;
 
 using Torvolio.CaltaRa.Elements.Roof;
 
@@ -473,7 +472,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			}
 			catch(Exception e)
 			{
-				Logging.Log(this,"GetMatrix",e.Message, LoggingType.eError);
+				Logging.Log(this,"GetMatrix",e.Message, LoggingType.Error);
 				return null;
 			}
 		}
@@ -580,7 +579,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(null, ex.StackTrace, LoggingType.eError);
+                Logging.Log(null, ex.StackTrace, LoggingType.Error);
                 return null;
             }
         }
@@ -654,7 +653,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.eError);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -680,7 +679,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.eError);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -693,7 +692,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.eError);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }
@@ -1133,7 +1132,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 			// A second head cut is drawn only if it exists, the first cut is not parallel to the
 			// axis, and material remains below the first cut.
-			if(Rafter.CutType2 != eRafterCutType.eCutNone && Rafter.CutType1 != eRafterCutType.eCutParallelAxis && Rafter.Height - dy > 0.001f)
+			if(Rafter.CutType2 != eRafterCutType.eNothing && Rafter.CutType1 != eRafterCutType.eCutParallelAxis && Rafter.Height - dy > 0.001f)
 			{
 				if(Rafter.CutType2 == eRafterCutType.eCutParallelAxis)
 				{

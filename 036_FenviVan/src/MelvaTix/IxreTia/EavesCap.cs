@@ -5,7 +5,6 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 
-using Torvolio.CaltaRa.Serializing;
 using System.Runtime.Serialization;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;

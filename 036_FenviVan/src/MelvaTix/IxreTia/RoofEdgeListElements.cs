@@ -6,7 +6,6 @@ namespace FenviVan.MelvaTix.IxreTia
     using Torvolio.CaltaRa.Elements.Roof;
     using Torvolio.CyNcStruct.Lib3D;
     using Torvolio.CyCore;
-    using Torvolio.CyCore.Basic;
     using Torvolio.CyCore.Collections;
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo2D;

@@ -13,14 +13,11 @@ namespace FenviVan.MelvaTix.IxreTia
     using Torvolio.CyNcStruct;
     using Torvolio.CyNcStruct.CAM;
     using Torvolio.CyNcStruct.CAM;
-    using Torvolio.CyNcStruct.CAM.MachOper;
     using Torvolio.CyNcStruct.Lib3D;
-    using Torvolio.CyNcStruct.NcBaseTypes;
     using Torvolio.CyRoof;
     using Torvolio.PrilaZo;
     using GeoTools;
     using Elements.Roof;
-    using BatiCAM.NcStruct.CAM.HouseLapJoints;
 
     public partial class RoofStaticalStructure
     {

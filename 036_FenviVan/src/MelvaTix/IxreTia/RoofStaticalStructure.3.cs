@@ -19,8 +19,6 @@ using Torvolio.CyRoof;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.GraphVisu;
-using Torvolio.CaltaRa.Rendering;
 using FenviVan.MelvaTix.Elements.Beams;
 
 

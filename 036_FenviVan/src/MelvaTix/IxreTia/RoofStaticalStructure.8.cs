@@ -1,7 +1,6 @@
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore.Collections;
 using System;
-using Torvolio.CaltaRa.Elements.Beams;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
@@ -16,10 +15,8 @@ using Torvolio.PrilaZo;
 using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.Elements.Beams;
-using RoofAxisTags;
-using Torvolio.CyNcStruct.Bit;
 using Torvolio.CyNcStruct;
-using FenviVan.RennotraCAM.NcStruct.CAM.Birdmouths;
+using FenviVan.MiviLio.NcStruct.CAM.Birdmouths;
 using Torvolio.CaltaRa;
 
 namespace FenviVan.MelvaTix.IxreTia
@@ -475,7 +472,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
                 return false;
             }
-            catch { Logging.Log(null, "TestCollisonOfTwoElements", LoggingType.ERROR); return false; }
+            catch { Logging.Log(null, "TestCollisonOfTwoElements", LoggingType.Error); return false; }
         }
         /// <summary>
         /// Mit den Auflagerbalken(aus der Gaube) die ungebrochene Sparren trennen.

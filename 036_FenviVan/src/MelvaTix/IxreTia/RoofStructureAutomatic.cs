@@ -8,16 +8,12 @@ using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.Elements.Roof.Cladding;
-using FenviVan.MelvaTix.Elements.Roof.Openings;
 using FenviVan.MelvaTix.Elements.BeamTools;
-using FenviVan.MelvaTix.Gui.Roof;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Objects;
 using Torvolio.CyCore.Collections;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI;
-using Torvolio.CyCore.Databases;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct.Lib3D;

@@ -8,9 +8,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 	using Torvolio.CyCore;
 	using Torvolio.CyCore.Collections;
-	using Torvolio.CyCore.Converter;
 	using Torvolio.CyCore.Export;
-	using Torvolio.CyCore.FaceInfo;
 	using Torvolio.CyCore.Serialization;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyMath;
@@ -20,7 +18,6 @@ namespace FenviVan.MelvaTix.IxreTia
 	using Torvolio.CyRoof;
 	using Torvolio.PrilaZo;
 	using Torvolio.CaltaRa;
-	using Torvolio.CaltaRa.Converter;
 	using Torvolio.CaltaRa.Elements;
 	using Torvolio.CaltaRa.Elements.Roof;
 
@@ -170,7 +167,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				{
 					if(poly2.PointCount >0 && timbers.Count>0)
 					{
-						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpIntersection, new Poly2Ex(poly2), timbers);
+						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(poly2), timbers);
 						if(null!=temp)
 							retVal.AddRange(temp);
 					}
@@ -232,7 +229,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						int condVersPoly2Index = 0;
 						foreach (Poly2 condVersPoly2 in condVersHolesList)
 						{
-							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpIntersection, entryPoly2, condVersPoly2);
+							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, entryPoly2, condVersPoly2);
 
 							if(null==tempCAVersCondCavity)
 							{
@@ -315,7 +312,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						int condVersPoly2Index = 0;
 						foreach (Poly2 condVersPoly2 in condVersHolesList)
 						{
-							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpIntersection, entryPoly2, condVersPoly2);
+							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, entryPoly2, condVersPoly2);
 
 							if(null==tempCAVersCondCavity)
 							{

@@ -7,7 +7,6 @@ using System.Windows.Forms;
 
 using Infragistics.Win.Misc;
 
-using Torvolio.CACWrap;
 
 using Torvolio.CyMath.Util;
 using Torvolio.CyMath.Geo2D;

@@ -10,10 +10,8 @@ namespace FenviVan.MelvaTix.IxreTia
 	using Torvolio.CaltaRa;
 	using Torvolio.CaltaRa.Elements;
 	using Torvolio.CaltaRa.Elements.Roof;
-	using Torvolio.CaltaRa.Elements.Roof.CyRoof;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.PrilaZo.Configuration;
-	using Torvolio.PrilaZo.UI;
 
 
 	/// <summary>

@@ -74,7 +74,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             this._LineProps.LineColor = Color.Blue;
             this._LineProps.LineStyle = LineStyle.HDASHED;
-            this._LineProps.PenStyle = Torvolio.CyGUI.Drawing.PenStyle.DASH_LARGE;
+            this._LineProps.PenStyle = Torvolio.CyGUI.Drawing.PenStyle.Dash;
         }
 
         /// <summary>

@@ -9,7 +9,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Export;
 using Torvolio.CyCore;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Elements.Panel;
 using System.Collections.Generic;
 
 using FenviVan.MelvaTix.Elements.Beams;

@@ -12,7 +12,6 @@ using Torvolio.CyRoof;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Utils;
 
 namespace FenviVan.MelvaTix.IxreTia
 {

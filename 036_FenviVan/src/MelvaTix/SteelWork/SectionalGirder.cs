@@ -7,7 +7,6 @@ using System.Globalization;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Table;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -25,7 +24,7 @@ namespace FenviVan.MelvaTix.SteelWork
   /// </summary>
   public class SectionalGirder
   {
-    private static SteelTable mSteelTable = new SteelTable();
+    private static o.ac mSteelTable = new o.ac();
     /// <summary>
     /// A single shared instance serves all the static entry points. Its nfi is set up once in the
     /// constructor.

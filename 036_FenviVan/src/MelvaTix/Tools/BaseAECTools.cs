@@ -9,35 +9,19 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Plot;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Data;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Elements;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Enums;
-using Torvolio.CyCore.Wireframe;
-using Torvolio.CyCore.NcAdapter;
-using Torvolio.CyCore.NcAdapter.Elements;
-using Torvolio.CyCore.CoordinateSys;
 
 using Torvolio.CyCore.Guides;
 
-using Torvolio.CyCore.Display;
-using Torvolio.CyCore.Display.Diagnoses;
-using Torvolio.CyCore.Display.RenderOptions;
 using Torvolio.CyVisu;
 using Torvolio.CyGUI.Dialogs;
 using Torvolio.CyGUI;
 
 using FenviVan.MelvaTix.Elements.Beams;
-using FenviVan.MelvaTix.WComponents;
-using FenviVan.MelvaTix.Intrfaces;
-using FenviVan.MelvaTix.StructuralCalculator;
-using FenviVan.MelvaTix.Data.Enums;
-using FenviVan.MelvaTix.Project;
 
 using Cursor = Torvolio.CyCore.Cursors.Cursor;
 using Application = Torvolio.CyCore.Application;
@@ -640,7 +624,7 @@ namespace FenviVan.MelvaTix.Tools
         public override Tool.Result OnMouseLeave(object sender, EventArgs e, IViewMapGeo viewMap)
         {
 
-            return Tool.Result.CONTINUE;
+            return Tool.Result.GoOn;
         }
 
         public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)

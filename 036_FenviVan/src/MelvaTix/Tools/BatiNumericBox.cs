@@ -26,7 +26,7 @@ namespace FenviVan.MelvaTix.Tools
          {
             switch (this.ValueType)
             {
-               case NumericValueType.Nothing:
+               case NumericValueType.Common:
                   return eBatiNumericValueType.Nothing;
                case NumericValueType.Angle:
                   return eBatiNumericValueType.Angle;
@@ -41,7 +41,7 @@ namespace FenviVan.MelvaTix.Tools
             switch (value)
             {
                case eBatiNumericValueType.Nothing:
-                  this.ValueType = NumericValueType.Nothing;
+                  this.ValueType = NumericValueType.Common;
                   break;
                case eBatiNumericValueType.Angle:
                   this.ValueType = NumericValueType.Angle;

@@ -1,6 +1,5 @@
 namespace FenviVan.MelvaTix.Tools
 {
-	using Torvolio.CyCore.Cursor;
 	using Torvolio.CyCore.Tools;
 	using System;
 	

@@ -15,10 +15,8 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CySolid;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.ViewLabel;
 using Torvolio.CyCore.Guides;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.CoreObjects;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyRoof;
 using Torvolio.CyNcStruct.Lib3D;
@@ -278,7 +276,7 @@ namespace FenviVan.MelvaTix.Tools
 				{
 					Trace.WriteLine(" Distance : " + snapData.ToString());
 
-					if ( snapData.Type == SnapData.SnapType.EDGE )
+					if ( snapData.Type == SnapData.SnapType.Line )
 					{
 						if (snapData.SnapLineWC != null )
 						{

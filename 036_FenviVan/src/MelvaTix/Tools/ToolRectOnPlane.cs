@@ -9,24 +9,8 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Data;
-using Torvolio.CyCore.Display.RenderOptions;
-using Torvolio.CyCore.Elements;
-using Torvolio.CyCore.Enums;
-using Torvolio.CyCore.Experimental;
-using Torvolio.CyCore.Helpers;
-using Torvolio.CyCore.Interfaces;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.UndoAction;
-using Torvolio.CyCore.Wireframe;
-using Torvolio.CyCore.CoordinateSys;
-using Torvolio.CyCore.Helpers.FaceWork;
-using Torvolio.CyCore.Solids;
-using Torvolio.CyCore.Linetypes;
-using Torvolio.CyCore.Serializers;
-using Torvolio.CyCore.Nurbs;
 
-using FenviVan.MelvaTix.Intrfaces;
 using Torvolio.PrilaZo;
 
 namespace FenviVan.MelvaTix.Tools
@@ -90,11 +74,11 @@ namespace FenviVan.MelvaTix.Tools
                 else if  (this.Count > 1)
                 {
                     this.P2 = new Vector3(this.targetPoint);
-                    return Tool.Result.DONE;
+                    return Tool.Result.Done;
                 }
                
             }
-            return Tool.Result.CONTINUE;
+            return Tool.Result.GoOn;
 
 
         }

@@ -12,7 +12,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyCore.Measurement;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.WraperDXFDeviceMapper;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Base;

@@ -15,7 +15,6 @@ using Torvolio.CyGUI;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.WraperDXFDeviceMapper;
 
 
 namespace FenviVan.MelvaTix.DortaRo.V2D

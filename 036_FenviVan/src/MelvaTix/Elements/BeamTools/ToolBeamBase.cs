@@ -7,8 +7,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Commands;
-using Torvolio.CyCore.Ncad;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyNcStruct;
@@ -20,12 +18,9 @@ using FenviVan.MelvaTix.Elements;
 using FenviVan.MelvaTix.IxreTia;
 using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Roof;
-using FenviVan.MelvaTix.Elements.Openings;
-using FenviVan.MelvaTix.Elements.Dormer;
 using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.Tools;
 using Torvolio.CyRoof;
-using FenviVan.MelvaTix.IxreTia.Joints;
 
 namespace FenviVan.MelvaTix.Elements.BeamTools
 {
@@ -321,7 +316,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                         {
                             beamRafter = new BeamRafter(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
                             beamRafter.ConstructSolidGeometry();
-                            beamRafter.AddUndoEntry(Document.UndoMode.ModifyDocument, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert);
+                            beamRafter.AddUndoEntry(Document.UndoMode.ModifyDocument, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
                             beamRafter.InsertTreeToDocument(TreeArgs.defaultTreeArgs, base.foil, true);
                         }
                         else
@@ -329,7 +324,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             BeamRafter beamRafter2 = baseRoofCrease.CreateRafter(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
                             // The crease is recorded in the undo entry before it is removed, so
                             // undo restores it as it was before the rafter was added.
-                            TreeUndoEntry treeUndoEntry = new TreeUndoEntry(base.document, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Delete, this.undoText);
+                            TreeUndoEntry treeUndoEntry = new TreeUndoEntry(base.document, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, this.undoText);
                             treeUndoEntry.AddUndoElement(baseRoofCrease);
                             treeUndoEntry.CloseEntry();
                             // The crease leaves the document while its rafters, joints and
@@ -608,7 +603,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
         public override void Menu_CancelClick(object sender, EventArgs e)
         {
             this.UpdateAllViews(ViewUpdateReason.ResetView);
-            base.document.ToolStack.Pop(Result.Cancel);
+            base.document.ToolStack.Pop(Result.Abort);
         }
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
@@ -616,7 +611,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             // Escape completes the tool whatever the base handler returned.
             if (e.KeyCode == Keys.Escape)
             {
-                return Result.Complete;
+                return Result.Done;
             }
             // Placement keys are handled only once at least one point has been placed.
             if (this.Count > 0 && base.Count >= 1 && this.ChangeCursorStyle(e.KeyCode))

@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore;
-using Torvolio.CyCore.ViewUI;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyGUI;
 using Torvolio.CyMath.Collections;

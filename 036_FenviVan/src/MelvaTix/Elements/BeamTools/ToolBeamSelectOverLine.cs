@@ -5,7 +5,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.ViewUI;
 using Torvolio.CyGUI;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
@@ -16,7 +15,6 @@ using Torvolio.CyNcStruct;
 using Torvolio.PrilaZo;
 using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.BeamTools;
-using FenviVan.MelvaTix.Elements.Relations;
 using FenviVan.MelvaTix.Tools;
 using Cursor = Torvolio.CyCore.Cursors.Cursor;
 

@@ -3,18 +3,14 @@ using System.Collections.Generic;
 using System.Text;
 using Torvolio.CyCore;
 using FenviVan.MelvaTix.Tools;
-using Torvolio.CyCore.Base;
 using System.Drawing;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
-using Torvolio.CyMath.Base;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Controls;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyCore.Tools.Torvolio;
 using FenviVan.MelvaTix.Elements.Beams;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Elements;
@@ -75,18 +71,18 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					if (obj is AECElement) {
 						Triangle3List tri =  CursorMulti3D.SurfaceUnderCursor(this, point);
 						// No surface under the cursor means the click selects nothing.
-						if (tri == null) return Result.Running;
+						if (tri == null) return Result.GoOn;
 						rayPN.Point.Tag = tri;
 						rayPN.Tag = obj;
 						(beam.Bough.Tag as Vector3).Tag = rayPN;
 					}
 					else if (!(obj is Line3)) {
-						return Result.Running;
+						return Result.GoOn;
 					}
 				}
 				AddSelectedObject(ShiftSelectionActive, beam);
 			}
-			return Result.Running;
+			return Result.GoOn;
 		}
 		
 		/// <summary>

@@ -3,9 +3,7 @@ using System.Text;
 using Torvolio.PrilaZo;
 
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Tools.Torvolio;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using FenviVan.MelvaTix.Elements.Common;
@@ -15,8 +13,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Base;
-using Torvolio.CyMath.Controls;
 
 namespace FenviVan.MelvaTix.Elements.BeamTools
 {

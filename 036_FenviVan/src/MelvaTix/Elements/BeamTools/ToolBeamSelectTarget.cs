@@ -1,7 +1,6 @@
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore;
-using Torvolio.CyCore.ViewUI;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyGUI;
 using Torvolio.CyMath.Collections;
@@ -12,7 +11,6 @@ using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct;
 using Torvolio.PrilaZo;
 using FenviVan.MelvaTix.Elements.Beams;
-using FenviVan.MelvaTix.Elements.Relations;
 using System.Windows.Forms;
 using Cursor = Torvolio.CyCore.Cursors.Cursor;
 

@@ -5,9 +5,7 @@ using System.Drawing;
 using Torvolio.PrilaZo;
 
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Tools.Torvolio;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using FenviVan.MelvaTix.Elements.Common;
@@ -17,11 +15,8 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Base;
-using Torvolio.CyMath.Controls;
 using Torvolio.CyCore.Guides;
 using FenviVan.MelvaTix.Tools;
-using Torvolio.CaltaRa.Tools.Torvolio;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyNcStruct.Lib3D;
 
@@ -143,7 +138,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				PlanePN rayPN = SnapPlanePN(out obj);
 				
 				// Nothing under the cursor: the click is ignored and the tool keeps running.
-				if (rayPN == null) return Result.Running;
+				if (rayPN == null) return Result.GoOn;
 					
 				if (obj is Line3) {
 					Line3 l = obj as Line3;
@@ -175,7 +170,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					AddSelectedPlane(ShiftSelectionActive, rayPN, l);
 				}
 			}
-			return Result.Running;
+			return Result.GoOn;
 		}
 		
 		protected Result AddSelectedPlane(bool multiSelect, PlanePN pln, Line3 l3)
@@ -218,7 +213,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			FireOnSelectedObject(this, new ToolEventSenderArgs(pln));
 			
 			this.UpdateTargetBeams();
-			return Result.Running;
+			return Result.GoOn;
 		}
 	}
 }

@@ -3,9 +3,7 @@ using System.Text;
 using Torvolio.PrilaZo;
 
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Tools.Torvolio;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using FenviVan.MelvaTix.Elements.Beams;
@@ -14,9 +12,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Base;
-using Torvolio.CyMath.Controls;
-using Torvolio.CyCore.Elements;
 
 namespace FenviVan.MelvaTix.Elements.BeamTools
 {

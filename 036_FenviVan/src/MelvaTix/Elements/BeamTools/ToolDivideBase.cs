@@ -4,7 +4,6 @@ using System.Collections;
 using System.Windows.Forms;
 
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Types;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
@@ -21,13 +20,11 @@ using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.Tools;
 
 using Torvolio.CyRoof;
 
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
-using Torvolio.CyNcStruct.Collections;
 
 using FenviVan.MelvaTix.IxreTia;
 using FenviVan.MelvaTix.Elements;
@@ -786,12 +783,12 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                     ResetTool();
                 }
 
-                return Result.success;
+                return Result.Done;
             }
             catch (Exception ex)
             {
                 Logging.Log(this, ex.StackTrace, LoggingType.Error);
-                return Result.failure;
+                return Result.GoOn;
             }
         }
 

@@ -1,28 +1,17 @@
 using System;
 using System.Text;
 
-using FenviVan.Document;
-using Torvolio.CaltaRa.Elements.Composites;
-using Torvolio.CaltaRa.Elements.Inhomogeneous;
-using Torvolio.CaltaRa.Elements.Reinforcements;
-using Torvolio.CyCore.BaseForm;
-using Torvolio.CyGUI.Forms;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyCore.Dimension;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore.Guides;
 using Torvolio.CyMath;
-using Torvolio.CyNcStruct.Elements;
-using Torvolio.CyNcStruct.Elements.Area;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyVisu.Surfaces;
 
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Decorations;
 
 using FenviVan.MelvaTix;
 using FenviVan.MelvaTix.Elements.Beams;
@@ -30,7 +19,6 @@ using FenviVan.MelvaTix.Elements.Roof;
 
 using FenviVan.MelvaTix.Tools;
 
-using Torvolio.ZenlaFen;
 
 namespace FenviVan.MelvaTix.Elements.BeamTools
 {

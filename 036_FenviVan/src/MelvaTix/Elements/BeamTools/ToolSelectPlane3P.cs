@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore;
-using Torvolio.CyCore.ViewUI;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyGUI;
 using Torvolio.CyMath.Collections;
@@ -17,7 +16,6 @@ using Torvolio.PrilaZo;
 using FenviVan.MelvaTix.Tools;
 using FenviVan.MelvaTix.Resources;
 using FenviVan.MelvaTix.Elements.BeamTools;
-using Infragistics.Win.AppStyling;
 using Cursor = Torvolio.CyCore.Cursors.Cursor;
 
 

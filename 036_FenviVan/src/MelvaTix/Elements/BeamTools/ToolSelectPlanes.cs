@@ -4,31 +4,17 @@ using System.Text;
 using System.Drawing;
 using System.Windows.Forms;
 
-using Torvolio.ZenlaFen;
-using Torvolio.CyCore.Axes;
-using Torvolio.CyCore.BaseForm;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Guides;
-using Torvolio.CyCore.Plugins;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Labels;
 using Torvolio.CyCore;
-using Torvolio.CyCore.RenderEffects.Texture;
-using Torvolio.CyCore.Projections;
-using Torvolio.CyCore.BaseControls;
 
-using Torvolio.CyEvent;
 
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Decorations;
-using Torvolio.CaltaRa.Waves;
-using Torvolio.CaltaRa.Elements.Composites;
-using Torvolio.CaltaRa.Elements.Reinforcements;
 
 using Torvolio.CyGUI;
-using Torvolio.CyGUI.Forms;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -36,11 +22,8 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 
 using Torvolio.PrilaZo;
-using Torvolio.CyNcStruct.Import;
 
-using Torvolio.CyVisu.Surfaces;
 using FenviVan.MelvaTix;
-using FenviVan.Document;
 using FenviVan.MelvaTix.Tools;
 using FenviVan.MelvaTix.Resources;
 using FenviVan.MelvaTix.Elements.Beams;
@@ -80,7 +63,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			else if (e.KeyCode == Keys.ShiftKey && !_singleSelection)
 			{
 				ShiftSelectionActive = true;
-				return Tool.Result.success;
+				return Tool.Result.Done;
 			}
 
 			return base.OnKeyDown(sender, e, viewMap);
@@ -103,13 +86,13 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				InitContextMenu();
 			}
 
-			return Tool.Result.success;
+			return Tool.Result.Done;
 		}
 
 		public override void Menu_ExitClick(object sender, System.EventArgs e)
 		{
 			base.Menu_ExitClick(sender, e);
-			document.ToolStack.Pop(Tool.Result.canceled);
+			document.ToolStack.Pop(Tool.Result.Abort);
 		}
 
 		protected Tool.Result AddSelectedObject(bool multiSelect, PlanePN pln)
@@ -165,7 +148,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			FireOnSelectedObject(this, new ToolEventSenderArgs(pln));
 
 			AdaptToCursorBeamSelect();
-			return Tool.Result.success;
+			return Tool.Result.Done;
 		}
 
 		private void AdaptToCursorBeamSelect()
@@ -203,7 +186,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				PlanePN plPN = SnapPlanePN(out snappedObject);
 				if (plPN == null)
 				{
-					return Tool.Result.success;
+					return Tool.Result.Done;
 				}
 
 				// An edge or a guide has no surface, so triangles are built from the line, the
@@ -226,12 +209,12 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					// A click on an element with no surface under the cursor is ignored and
 					// nothing is selected.
 					if (thisSurface == null) 
-						return Tool.Result.success;
+						return Tool.Result.Done;
 					plPN.Point.Tag = thisSurface;
 				}
 				else
                 {
-					return Tool.Result.success;
+					return Tool.Result.Done;
                 }
 
 				plPN.Tag = snappedObject;
@@ -242,7 +225,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				Logging.Log(this, ex.StackTrace, LoggingType.Error);
 			}
 
-			return Tool.Result.success;
+			return Tool.Result.Done;
 		}
 		
 		public override void OnDeactivate(Tool.Result result)

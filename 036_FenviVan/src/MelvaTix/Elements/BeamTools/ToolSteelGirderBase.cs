@@ -8,8 +8,6 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Graphics;
-using Torvolio.CyCore.Enums;
 using Torvolio.CyCore.Tools;
 
 using Torvolio.CySolid;
@@ -20,7 +18,6 @@ using System;
 using System.Windows.Forms;
 
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Types;
 
 using Torvolio.CyNcStruct;
 
@@ -238,7 +235,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             Referenceplane = null;
             RefEdge = null;
 
-            return Result.success;
+            return Result.Done;
         }
     }
 }

@@ -5,19 +5,14 @@ using System.Windows.Forms;
 
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.UIElements;
-using Torvolio.CyGUI.UIElements.SubObjects;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.ElementsAEC;
 using Torvolio.CyNcStruct.Solids;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.UI;
 using Torvolio.Preview;
-using Torvolio.StructureLib;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {

@@ -166,7 +166,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         var eventDescr = eventArgs.Description;
         if (eventDescr != BaseObjectEventDescription.NoNotifiation)
         {
-          if (eventDescr == BaseObjectEventDescription.PropertyChanged)
+          if (eventDescr == BaseObjectEventDescription.Changed)
           {
             // Only a direct, non-reactive property change on an area marks the enclosing roof as
             // free timber work, so reactive updates do not switch that state.
@@ -190,7 +190,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     public override object GetUpdateData(TreeMutationReason reason)
     {
       // Transformations return no update data, so a move does not trigger a rebuild of the area.
-      if (reason == TreeMutationReason.Transformation)
+      if (reason == TreeMutationReason.Transformed)
       {
         return null;
       }
@@ -209,7 +209,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         // otherwise to the crease; undo keeps the default delegates.
         if (reason != TreeMutationReason.Undo)
         {
-          if (reason == TreeMutationReason.Update)
+          if (reason == TreeMutationReason.Changed)
           {
             var shape = crease.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
             Tree.SetUndoEntryDelegate = this;
@@ -249,7 +249,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     public override bool IsMutableBy(Modifications modification)
     {
       // Only transformation changes are accepted; every other modification is refused.
-      if (FlagSet.AnyFlagsSet(modification, Modifications.Transformation))
+      if (FlagSet.AnyFlagsSet(modification, Modifications.Transform))
       {
         return true;
       }

@@ -6,7 +6,6 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyCore.Controls;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Utility.Provider;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -16,17 +15,9 @@ using Torvolio.CyNcStruct.CAM;
 using Torvolio.CySolid;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Geometry;
-using Torvolio.CaltaRa.PropertyBag;
 using FenviVan.MelvaTix.Elements.Common;
-using FenviVan.MelvaTix.Geometry;
-using FenviVan.MelvaTix.Elements.Models.Houses;
-using Torvolio.CyVisu.Viewitems;
 using Torvolio.CyMath.Constants;
 using FenviVan.MelvaTix.Elements.Beams;
-using FenviVan.MelvaTix.TestObjects;
-using Torvolio.CyMath.Structures;
-using Torvolio.CyMath.Enums;
 using System.Windows.Forms;
 
 namespace FenviVan.MelvaTix.Elements.Beams
@@ -134,7 +125,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             String strSeperate1 = ResourceHelper.GetString("strSeperate") + " 1";
                             // The removal undo has to record the original elements before their
                             // trees are taken out of the document.
-                            TreeUndoEntry oldTreeUndo = new TreeUndoEntry(doc, UndoManager.UndoType.DeleteAElement, strSeperate1);
+                            TreeUndoEntry oldTreeUndo = new TreeUndoEntry(doc, UndoManager.UndoType.Deleted, strSeperate1);
 
                             foreach (SeperateInfo seperateInfo in arrangeList)
                             {
@@ -157,7 +148,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
                             //add new Beams and CHILDREN/ create NEW/CHILD UNDO
                             String strSeperate2 = ResourceHelper.GetString("strSeperate") + " 2";
-                            TreeUndoEntry newNcItemUndoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.InsertAElement, strSeperate2);
+                            TreeUndoEntry newNcItemUndoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.Inserted, strSeperate2);
 
                             foreach (SeperateInfo seperateInfo in arrangeList)
                             {

@@ -7,31 +7,17 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Controls;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Utility.Provider;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyVisu.Viewitems;
-using Torvolio.CyVisu.DataProvider;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Structures;
-using Torvolio.CyMath.Enums;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Interfaces;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.CAM;
-using Torvolio.CyRoof.Elements;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Geometry;
-using Torvolio.CaltaRa.PropertyBag;
-using Torvolio.CaltaRa.Commands.CommandProperties;
 using Torvolio.CySolid;
 using Torvolio.Preview;
-using FenviVan.MelvaTix.Elements.Models.Houses;
-using FenviVan.MelvaTix.Geometry;
 using FenviVan.MelvaTix.Elements.Common;
-using FenviVan.MelvaTix.Elements.Joinery;
-using FenviVan.MelvaTix.TestObjects;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {

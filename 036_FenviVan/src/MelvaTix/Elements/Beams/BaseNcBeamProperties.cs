@@ -3,15 +3,12 @@ using Torvolio.CyNcStruct;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.Configuration;
 using System.Drawing.Design;
-using Torvolio.CyGUI.Controls.Editors;
 using Infragistics.Win;
 using Torvolio.CyGUI.Base;
 using Torvolio.Preview;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CaltaRa;
-using FenviVan.MelvaTix.Editors;
-using Torvolio.CyNcStruct.Util;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using System.Windows.Forms;
@@ -23,7 +20,6 @@ using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.SteelWork;
 using System.Runtime.Serialization;
 using System.Security.Permissions;
-using FenviVan.Uxml;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {

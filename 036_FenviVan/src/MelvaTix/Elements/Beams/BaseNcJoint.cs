@@ -1,12 +1,10 @@
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Drawing.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.Materials;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu.Public;
@@ -14,7 +12,6 @@ using System;
 using System.Collections.Generic;
 
 
-using FenviVan.MelvaTix.Elements.Slab;
 
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Materials;
@@ -22,7 +19,6 @@ using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyVisu.Public.Bundled;
 using System.Linq;
 using System.Runtime.Serialization;
 
@@ -95,7 +91,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.MaterialsUpdated:
+                case DialogChangeReason.MaterialChanged:
                     // A material-only change updates the existing scene nodes and leaves the
                     // geometry alone.
                     this.UpdateVisualMaterials();
@@ -132,7 +128,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -190,7 +186,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -205,7 +201,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -259,7 +255,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 
@@ -287,7 +283,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             break;
                         case BaseObjectEventDescription.DATA__REAPPLIED:
                             break;
-                        case BaseObjectEventDescription.MOTION:
+                        case BaseObjectEventDescription.Moved:
                             break;
                         case BaseObjectEventDescription.MOTION__FINISHED:
                             break;
@@ -302,7 +298,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
 
             // This runs even when the block above threw, so the base always gets the update.
@@ -338,7 +334,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return;
             }
         }
@@ -356,7 +352,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return null;
             }
         }
@@ -389,7 +385,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return new List<AECElement> ();
             }
         }
@@ -428,7 +424,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     if (casted != null) return casted;
                 }
                 
-                Torvolio.PrilaZo.Logging.Log(this, "Grrr", LoggingType.WARNING);                
+                Torvolio.PrilaZo.Logging.Log(this, "Grrr", LoggingType.Warning);                
 
                 // Null at this point. Callers such as Bough then throw a NullReferenceException.
                 return casted;
@@ -481,7 +477,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
             }
         }
 

@@ -11,7 +11,6 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CyCore.Base;
 
 using System.Runtime.Serialization;
 using System.Windows.Forms;

@@ -10,17 +10,14 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Collections;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyNcStruct.Joints;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
 using System.Drawing.Design;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Controls.Editors;
 using Infragistics.Win;
 using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.SteelWork;
-using FenviVan.MelvaTix.Editors;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {
@@ -167,7 +164,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             // Move, material change, point move, rotate, scale and cut are accepted; every other
             // modification is refused.
             if (FlagSet.AnyFlagsSet(modification, 
-                Modifications.BaseObjectMove))
+                Modifications.Move))
             {
                 return true;
             }
@@ -177,9 +174,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return true;
             }
             if (FlagSet.AnyFlagsSet(modification, 
-                Modifications.BaseObjectMovePoint |
-                Modifications.BaseObjectRotate | 
-                Modifications.BaseObjectScale))
+                Modifications.MoveVertex |
+                Modifications.Rotate | 
+                Modifications.Scale))
             {
                 return true;
             }
@@ -214,7 +211,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             break;
                         case BaseObjectEventDescription.BaseObjectRefChanged:
                             break;
-                        case BaseObjectEventDescription.BaseObjectPositionChanged:
+                        case BaseObjectEventDescription.Moved:
                             break;
                         case BaseObjectEventDescription.BaseObjectMeshVersionChanged:
                             break;
@@ -223,8 +220,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             // joint.
                             this.AddReferenceTo(joint);
                             break;
-                        case BaseObjectEventDescription.BaseObjectParameterChanged:
-                        case BaseObjectEventDescription.BaseObjectCreated:
+                        case BaseObjectEventDescription.Changed:
+                        case BaseObjectEventDescription.Created:
                             // this notification can occure during the joint
                             // creation when the elements were added to the collection.
                             // Refresh the view to update the element settings.

@@ -2,7 +2,6 @@ using System;
 
 using Torvolio.CyCore;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Base;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;

@@ -2,13 +2,8 @@ using System;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
 using Torvolio.PrilaZo;
-using Torvolio.CyGUI.App;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo.Serialization;
-using Torvolio.CyCore.Base;
-using Torvolio.PrilaZo.Undo;
-using Torvolio.PrilaZo.Observer;
-using Torvolio.CaltaRa.Elements.Common;
 
 using System.Runtime.Serialization;
 

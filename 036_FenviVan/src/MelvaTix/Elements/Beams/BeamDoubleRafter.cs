@@ -2,17 +2,9 @@ using System;
 using System.Windows.Forms;
 
 using Torvolio.CyMath;
-using Torvolio.CyGui;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Snap;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Entities;
 using Torvolio.CyNcStruct;
-using Torvolio.CyRoof.MelvaTix;
-using FenviVan.MelvaTix.Elements.Windows;
-using FenviVan.MelvaTix.Elements.Solids;
-using FenviVan.MelvaTix.Visitor;
-using FenviVan.MelvaTix.Schema;
 using System.Runtime.Serialization;
 
 namespace FenviVan.MelvaTix.Elements.Beams

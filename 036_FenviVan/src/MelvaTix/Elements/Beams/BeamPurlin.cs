@@ -8,21 +8,15 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Utilities;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.Solids;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.GUI.Base;
 using Torvolio.CyNcStruct.CAM;
-using Torvolio.CyNcStruct.Lib2D;
 using Torvolio.CaltaRa.Elements.Roof;
-using FenviVan.MelvaTix.Elements.Beams.Support;
 
 using FenviVan.MelvaTix.Elements.Roof;
-using FenviVan.MelvaTix.Structural;
 using FenviVan.MelvaTix.Elements.Common;
-using FenviVan.MelvaTix.Elements.Beams.SpliceBeams;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {
@@ -217,7 +211,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         #region IsMutableBy()
         public override bool IsMutableBy( Modifications modification )
         {
-            if (modification.AnyFlagsSet(Modifications.TopologicalDelete))
+            if (modification.AnyFlagsSet(Modifications.Delete))
                 return true;
 
             if (modification.AnyFlagsSet(Modifications.TopologicalSelect))    // S
@@ -229,8 +223,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return true;
 
             if (modification.AnyFlagsSet(Modifications.GeometricalMag | 
-                                         Modifications.GeometricalMirror | 
-                                         Modifications.GeometricalRot))    // M|D|R
+                                         Modifications.Mirror | 
+                                         Modifications.Rotate))    // M|D|R
                 return true;
 
             return false;

@@ -14,17 +14,13 @@ using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.GUI.Base;
-using Torvolio.CyNcStruct.Lib2D;
 using Torvolio.CyNcStruct.Solids;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 
-using FenviVan.MelvaTix.Structural;
 using FenviVan.MelvaTix.IxreTia;
 using FenviVan.MelvaTix.Elements.Roof;
-using FenviVan.MelvaTix.Elements.Beams.Support;
 using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.Tools;
 
@@ -92,9 +88,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch( nameCase )
             {
-                case TypeNameCase.eOne:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strBeamRafter");
-                case TypeNameCase.ePlural:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strBeamRafters");
                 default:
                     return ResourceHelper.GetString("strBeamRafter");
@@ -139,7 +135,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Errors are only logged, so a failure leaves the document unchanged and reports
                 // nothing to the caller.
-                Logging.Log( null, e.StackTrace, Torvolio.PrilaZo.LoggingType.eError );
+                Logging.Log( null, e.StackTrace, Torvolio.PrilaZo.LoggingType.Error );
             }
         }
         #endregion CreateAndInsert()
@@ -234,7 +230,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, Torvolio.PrilaZo.LoggingType.eError );
+                Logging.Log( this, e.StackTrace, Torvolio.PrilaZo.LoggingType.Error );
                 return false;
             }  
         }
@@ -299,11 +295,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
             // Scaling, mirroring, rotation, deletion and selection are allowed; every other
             // change, such as a plain move, is rejected here.
             if (modification.AnyFlagsSet(Modifications.GeometricalMag | 
-                                         Modifications.GeometricalMirror | 
-                                         Modifications.GeometricalRot))    // M|D|R
+                                         Modifications.Mirror | 
+                                         Modifications.Rotate))    // M|D|R
                 return true;
 
-            if (modification.AnyFlagsSet(Modifications.TopologicalDelete))
+            if (modification.AnyFlagsSet(Modifications.Delete))
                 return true;  
 
 
@@ -398,7 +394,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, LoggingType.eError );
+                Logging.Log( this, e.StackTrace, LoggingType.Error );
             }
         }
         #endregion Insert2DRep()
@@ -448,7 +444,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, LoggingType.eError );
+                Logging.Log( this, e.StackTrace, LoggingType.Error );
             }
         }
         #endregion UpdateBoughFromProperties()
@@ -466,7 +462,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     switch( eventArgs.Description )
                     {
-                        case BaseObjectEventDescription.ePropertyChanged:
+                        case BaseObjectEventDescription.Changed:
 
                             int exSkArt = -1;
                             Matrix34 mrk = null;
@@ -490,7 +486,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
                             UpdateBoughFromProperties();
                             break;
-                        case BaseObjectEventDescription.eMatMatChanged:
+                        case BaseObjectEventDescription.MaterialUpdated:
                             // Material changes do not rebuild manually edited geometry.
                             if( IsManuel(ComponentManuelFlags.geometrical) )
                                 break;
@@ -516,7 +512,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, LoggingType.eError );
+                Logging.Log( this, e.StackTrace, LoggingType.Error );
             }
         }
         #endregion UpdateModified()

@@ -9,7 +9,6 @@ using Torvolio.CyCore;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Snapper;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;

@@ -8,7 +8,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.ReferenceObjects.Paint;
 using Torvolio.CyNcStruct;
 using Torvolio.CyVisu;
 using Torvolio.CaltaRa;
@@ -82,9 +81,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // Any case other than plural uses the singular name.
                 default:
                     return ResourceHelper.GetString("strTrimmerJoint");
-                case TypeNameCase.plural:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strTrimmerJoints");
-                case TypeNameCase.singular:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strTrimmerJoint");
             }
         }
@@ -140,7 +139,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             base.OnBaseObjectNotification(eventArgs);
 
-            if (eventArgs.Description == BaseObjectEventDescription.ChildModified)
+            if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
             {
                 BaseRoofWindow brw = eventArgs.Sender as BaseRoofWindow;
 
@@ -431,7 +430,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.ChildModified:
+                        case BaseObjectEventDescription.ChildElementModified:
                             // Every roof window and chimney on the owning roof face is checked,
                             // and only those this trimmer references set the flag. A trimmer
                             // without a roof face parent is skipped.
@@ -521,7 +520,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             }
                             break;
 
-                        case BaseObjectEventDescription.AddedToObject:
+                        case BaseObjectEventDescription.Added:
                             //Wird ein neues Replacement hinzugefuegt, werden alle
                             //Trimmers in der Bau-Struktur
                             //neu berechnet.

@@ -154,7 +154,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		{
 			switch (nameCase)
 			{
-				case Torvolio.CyGUI.Base.TypeNameCase.ePlural:
+				case Torvolio.CyGUI.Base.TypeNameCase.Plural:
 					return ResourceHelper.GetString("strBeamValleyBoards");
 				default:
 					return ResourceHelper.GetString("strBeamValleyBoard");
@@ -278,7 +278,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
                 return null;
             }
 		}
@@ -315,7 +315,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
                 return null;
             }
 		}
@@ -400,7 +400,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
                 return null;
             }
 		}
@@ -481,7 +481,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
                 return null;
             }
 		}
@@ -509,7 +509,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
                 return null;
             }
 		}
@@ -562,7 +562,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
                 return false;
             }
 		}
@@ -591,7 +591,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
             }
 		}
 
@@ -642,7 +642,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                         baseRoofShape = baseRoofCrease.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
                         // The whole roof shape is recorded for undo before its tree is removed and
                         // rebuilt with the new board.
-                        TreeUndoEntry treeUndoEntry = new TreeUndoEntry(document, UndoManager.UndoType.eTransformed, undoTextRef);
+                        TreeUndoEntry treeUndoEntry = new TreeUndoEntry(document, UndoManager.UndoType.Transformed, undoTextRef);
                         treeUndoEntry.AddUndoElement(baseRoofShape);
                         treeUndoEntry.CloseEntry();
                         disableAllViewMans = BatiUtils.GetDisableAllViewMans(document);
@@ -665,7 +665,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
             }
             finally
             {
@@ -688,7 +688,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
             }
 		}
 
@@ -715,7 +715,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
             }
 		}
 	}

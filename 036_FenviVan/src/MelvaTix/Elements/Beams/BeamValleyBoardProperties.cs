@@ -3,16 +3,9 @@ using System;
 using System.Runtime.Serialization;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Elements;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.PropType;
-using Torvolio.CyCore.Elements.RC;
-using Torvolio.CyCore.Tools.ImportExport;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.XML;
-using Torvolio.PrilaZo.Log;
-using Torvolio.PrilaZo.Data;
 using Torvolio.PrilaZo.Configuration;
 
 
@@ -21,24 +14,16 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Graphics;
 
 using Torvolio.CySolid;
 
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
 
-using Torvolio.CaltaRa.Enums;
-using Torvolio.CaltaRa.Tools;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Windows;
-using Torvolio.CaltaRa.Tools.Generic;
-using Torvolio.CaltaRa.Elements.General;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Dialogs;
-using Torvolio.CyGUI.Dialogs.Data;
-using Torvolio.CyGUI.Dialogs.Provider;
 
 
 

@@ -1,11 +1,9 @@
 using System;
 using Torvolio.CyCore;
-using Torvolio.CyCore.V3D;
 using Torvolio.CyGUI.Dialogs;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Editors;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;
@@ -13,11 +11,8 @@ using Torvolio.PrilaZo;
 using System.Diagnostics;
 
 
-using FenviVan.MelvaTix.Metadata;
 
-using Torvolio.CyNcStruct.Materials;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyNcStruct.Dialogs;
 
 using Torvolio.CySolid;
 using Torvolio.CyVisu.Public;
@@ -188,7 +183,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Any exception is logged and reported as false, so a bad defaults store does not
                 // break the dialog.
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }
@@ -202,7 +197,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }
@@ -266,7 +261,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }

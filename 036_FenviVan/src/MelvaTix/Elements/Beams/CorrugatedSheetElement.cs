@@ -2,42 +2,28 @@ using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Drawing.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Intersect;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.Materials;
 using Torvolio.CyNcStruct.Solids;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Public.Experimental;
 using System;
 
 
 using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.Elements.Roof.Cladding;
-using FenviVan.MelvaTix.Elements.Slab;
-using FenviVan.MelvaTix.Metadata;
-using FenviVan.MelvaTix.Metadata.Roof;
 
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CaltaRa.MEP;
-using Torvolio.CaltaRa.Metadata;
 using Torvolio.CyGUI.Dialogs;
-using Torvolio.CyGUI.Editors;
 
-using Torvolio.CyGUI.RibbonBar;
-using Torvolio.CyMath.Base;
 
-using Torvolio.CyMath.Sparse;
 
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.CyVisu.Public.Bundled;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Point = Torvolio.CyMath.Geo2D.Point;
@@ -122,7 +108,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch (nameCase)
             {
-                case TypeNameCase.TypeName_Nominative_Plural:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strCorrugatedSheetElements");
                 case TypeNameCase.TypeName_Genitive:
                     return ResourceHelper.GetString("strCorrugatedSheetElementGenitive");

@@ -4,7 +4,6 @@ using System.Runtime.Hosting;
 
 using Torvolio.CyMath;
 using Torvolio.CyCore;
-using Torvolio.CyMath.Iso;
 using Torvolio.CyRoof;
 using Torvolio.CyVisu;
 
@@ -13,29 +12,18 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Log;
-using Torvolio.PrilaZo.XML;
 using Torvolio.PrilaZo.Collections;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.MArray;
 using Torvolio.PrilaZo.IO;
 
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Lib3D;
-using Torvolio.CyNcStruct.Lib2D;
 
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Dialogs;
 
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Enums;
-using Torvolio.CaltaRa.Tools.Generic;
-using Torvolio.CaltaRa.Elements.Roofs;
-using Torvolio.CaltaRa.Plugins.AECModes;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CyGUI.Dialogs.Data;
-using Torvolio.CaltaRa.Ex_Import;
-using Torvolio.CaltaRa.Tools.Ex_Import;
 
 using FenviVan.MelvaTix.Elements.BeamTools;
 

@@ -1,22 +1,17 @@
 using System;
 using Torvolio.CyCore;
-using Torvolio.CyCore.V3D;
 using Torvolio.CyGUI.Dialogs;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Editors;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;
 using Torvolio.PrilaZo;
 
 
-using FenviVan.MelvaTix.Metadata;
 
-using Torvolio.CyNcStruct.Materials;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyNcStruct.Dialogs;
 
 using Torvolio.CySolid;
 using Torvolio.CyVisu.Public;

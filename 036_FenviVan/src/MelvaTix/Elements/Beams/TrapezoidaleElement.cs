@@ -8,7 +8,6 @@ using CyCore = Torvolio.CyCore;
 using CyVisu = Torvolio.CyVisu;
 using CyGUI = Torvolio.CyGUI;
 using CyNC = Torvolio.CyNcStruct;
-using Torvolio.CyCore.Documents;
 using Torvolio.CyCore;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyVisu;
@@ -19,24 +18,10 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyNcStruct.Nurbs;
-using Torvolio.CyNcStruct.Directories;
-using Torvolio.CyNcStruct.MDirectories;
-using Torvolio.CyNcStruct.RDirectories;
-using Torvolio.CyCore.Undo;
 using Torvolio.CyCore.Views;
 using Torvolio.PrilaZo;
-using Torvolio.CyCore.FEM;
-using Torvolio.CyVisu.Graph;
-using Torvolio.CyVisu.Graph.Layers;
-using Torvolio.CyVisu.Graph.Figures;
-using Torvolio.CyVisu.Graph.Graj;
 using Torvolio.CyNcStruct;
-using Torvolio.CyCore.Annotations;
 using FenviVan.MelvaTix.Elements.Roof.Cladding;
-using FenviVan.MelvaTix.Elements.Roof.Shapes;
-using FenviVan.MelvaTix.Elements.Slabs;
-using FenviVan.MelvaTix.Elements.Structure.Columns;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {
@@ -120,13 +105,13 @@ namespace FenviVan.MelvaTix.Elements.Beams
                         return ResourceHelper.GetString("strTrapezoidaleElement");
                     }
 
-                case CyGUI.Base.TypeNameCase.plural:
+                case CyGUI.Base.TypeNameCase.Plural:
                     {
                         return ResourceHelper.GetString("strTrapezoidaleElements");
                     }
 
                 // Any unlisted case falls back to the singular name.
-                case CyGUI.Base.TypeNameCase.singular:
+                case CyGUI.Base.TypeNameCase.Singular:
                 default:
                     {
                         return ResourceHelper.GetString("strTrapezoidaleElement");

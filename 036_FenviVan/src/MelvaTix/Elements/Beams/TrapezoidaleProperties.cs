@@ -2,9 +2,7 @@ using System;
 using System.Runtime.Serialization;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Undo;
 
-using Torvolio.CyVisu.Graph;
 
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
@@ -16,19 +14,11 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.Nurbs;
-using Torvolio.CyNcStruct.Extrude;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyNcStruct.Directories;
-using Torvolio.CyNcStruct.MDirectories;
-using Torvolio.CyNcStruct.RDirectories;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Log;
 using Torvolio.PrilaZo.Configuration;
 using FenviVan.MelvaTix.Elements.Roof.Cladding;
-using FenviVan.MelvaTix.Elements.Slabs;
-using FenviVan.MelvaTix.Elements.Walls;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {
@@ -186,7 +176,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Only the stack trace is logged. The caller sees false and does not get the
                 // exception.
-                Logging.Log(this, ex.StackTrace, LoggingType.Fehler);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }
@@ -213,7 +203,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Fehler);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }
@@ -299,7 +289,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Fehler);
+                Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 return false;
             }
         }

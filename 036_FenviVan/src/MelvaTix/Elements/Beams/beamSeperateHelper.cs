@@ -1,12 +1,8 @@
 using System.Collections.Generic;
 using Torvolio.CyRoof;
-using Torvolio.CyRoof.Elements;
-using Torvolio.CyMath.Structures;
 using Torvolio.CyMath;
-using Torvolio.CyMath.Elements;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Constants;
-using Torvolio.CyCore.Utility;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyNcStruct;

@@ -4,12 +4,9 @@ using System.Windows;
 using System.Windows.Forms;
 
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Manager;
-using Torvolio.CyCore.Elements;
 using Torvolio.PrilaZo.Configuration;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Layer;

@@ -238,7 +238,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numWidth.MinValue = -1000.0;
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1.0;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyNumericValueType_Double;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // lblHeight
             // 
@@ -254,7 +254,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numHeight.MinValue = -1000.0;
             this.numHeight.Name = "numHeight";
             this.numHeight.Value = 1.0;
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyNumericValueType_Double;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // ultraGroupBoxForm
             // 
@@ -449,7 +449,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numLenX.MinValue = -1000.0;
             this.numLenX.Name = "numLenX";
             this.numLenX.Value = 1.0;
-            this.numLenX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyNumericValueType_Double;
+            this.numLenX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             // 
             // labelLenX
             // 

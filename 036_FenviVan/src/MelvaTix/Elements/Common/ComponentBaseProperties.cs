@@ -11,27 +11,20 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Tools.Torvolio;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Attributes.Render;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Xml;
 
-using Torvolio.ZenlaFen;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.CyVisu.DxF;
 
 using FenviVan.MelvaTix.Tools;
 using Torvolio.CyCore.Graphics3D;
-using Torvolio.CyVisu.Element.Beam;
 
 namespace FenviVan.MelvaTix.Elements.Common
 {

@@ -3,7 +3,6 @@ using System;
 using FenviVan.MelvaTix.Tools;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore.Collections;
 using Torvolio.PrilaZo;

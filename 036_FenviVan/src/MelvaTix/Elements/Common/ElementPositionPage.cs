@@ -8,18 +8,11 @@ using System.Windows.Forms;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.CyOglKontrol;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Layout;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.NcWSFramework;
-using Torvolio.CyNcStruct.NcWSFramework.NcPara;
-using Torvolio.CyMath.CyR3;
-using Torvolio.CaltaRa.Base.UI;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.BuiltInParts;
 using Torvolio.CaltaRa.Materials;
 
 using FenviVan.MelvaTix.Elements.Beams;
@@ -426,7 +419,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numDistance.MinValue = -1000D;
             this.numDistance.Name = "numDistance";
             this.numDistance.Value = ((double)(1D));
-            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MetricLength;
+            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDistance.ValueChanged += new System.EventHandler(this.numDistance_ValueChanged);
             // 
             // labelDistance
@@ -443,7 +436,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numRefPlaneDist.MinValue = -1000D;
             this.numRefPlaneDist.Name = "numRefPlaneDist";
             this.numRefPlaneDist.Value = ((double)(1D));
-            this.numRefPlaneDist.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MetricLength;
+            this.numRefPlaneDist.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblRefPlaneDist
             // 

@@ -5,14 +5,10 @@ using System.Collections.Generic;
 
 using Infragistics.Win;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyCore.Elements;
-using Torvolio.PrilaZo.Controls;
-using Torvolio.PrilaZo.Manager;
 using Torvolio.CaltaRa.Elements.Roof;
 
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Base;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements;
 
@@ -22,10 +18,8 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CyRoof;
-using Torvolio.CyRoof.Base;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.App;
 using Torvolio.CyCore.Collections;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Layer;
@@ -33,7 +27,6 @@ using Torvolio.CaltaRa.Elements.Layer;
 
 using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.IxreTia;
-using Torvolio.CyCore.Base;
 
 
 namespace FenviVan.MelvaTix.Elements.Common

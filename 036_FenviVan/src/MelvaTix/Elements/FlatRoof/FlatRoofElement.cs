@@ -160,9 +160,9 @@
                     // the contour line stays on top.
                     viewMan.InsertPoly3(this, p.OutsidePoly, lp, fp, V2DObjectBehaviorFlags.MenuVisible | V2DObjectBehaviorFlags.SelectionVisible | V2DObjectBehaviorFlags.RelatedVisible, drawingPriority - 1);
                     // Zeichnen der gestrichelten Zuschneidekante.
-                    fp = new HatchFillProperties(FillStyle.Transparent, Color.Gray);
+                    fp = new HatchFillProperties(FillStyle.Empty, Color.Gray);
                     lp = new LineProperties();
-                    lp.PenStyle = PenStyle.Dashed;
+                    lp.PenStyle = PenStyle.Dash;
                     // The dashed line is the drawn contour before overhangs, shown inside the
                     // filled outside polygon.
                     viewMan.InsertPoly3(this, p.Contour, lp, fp, V2DObjectBehaviorFlags.MenuVisible | V2DObjectBehaviorFlags.SelectionVisible | V2DObjectBehaviorFlags.RelatedVisible, drawingPriority);
@@ -438,10 +438,10 @@
                     if (ReferenceEquals(this, root))
                     {
                         var updateData = GetUpdateData(TreeMutationReason.MutationInit);
-                        UpdateTree(Document.UndoMode.NoUndo, updateData, false, true, false);
+                        UpdateTree(Document.UndoMode.None, updateData, false, true, false);
                     }
                     else
-                        UpdateBough(this, Document.UndoMode.NoUndo);
+                        UpdateBough(this, Document.UndoMode.None);
                 }
                 else
                     Rebuild(true);
@@ -455,7 +455,7 @@
             public override bool IsMutableBy(Modifications modification)
             {
                 // No transformations are supported.
-                if (FlagSet.AnyFlagsSet(modification, Modifications.TransformationModifications))
+                if (FlagSet.AnyFlagsSet(modification, Modifications.Transform))
                     return false;
                 // Move, Rotate and Transform are still overridden, but this check stops them from
                 // being offered as modifications.
@@ -471,7 +471,7 @@
             public override ToolConstraint GetMutationConstraint(Tool tool, Modifications modification)
             {
                 var p = Props;
-                if (p != null && FlagSet.AnyFlagsSet(modification, Modifications.VertexModifications))
+                if (p != null && FlagSet.AnyFlagsSet(modification, Modifications.MoveVertex))
                     return new ToolConstraintPlane(p.Contour.GetPolygonPlane());
                 return base.GetMutationConstraint(tool, modification);
             }

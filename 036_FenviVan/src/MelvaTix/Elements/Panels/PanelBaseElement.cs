@@ -113,7 +113,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
             // nach Openingänderung oder -erzeugung am Wänden werden die erzeugten Öffungen
             // der Wand an Panele weitergeleitet
             switch (desc) {
-                case BaseObjectEventDescription.BoeTransformationChanged: {
+                case BaseObjectEventDescription.Transformed: {
                     // Only a wall moving or changing rebuilds the pockets. The panel is taken out
                     // of the view manager while its solids are rebuilt and put back afterwards, so
                     // the view is refreshed from the new geometry.
@@ -461,7 +461,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 }
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
+                Logging.Log(this, e.StackTrace, LoggingType.Debug);
             }
         }
 
@@ -517,7 +517,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 }
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
+                Logging.Log(this, e.StackTrace, LoggingType.Debug);
             }
         }
 
@@ -595,7 +595,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return added;
             }
             catch (Exception ex) {
-                Logging.Log(this, ex.StackTrace, LoggingType.logOnlyFile);
+                Logging.Log(this, ex.StackTrace, LoggingType.Debug);
                 return false;
             }
         }
@@ -628,7 +628,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return solidTopPlanes;
             }
             catch (Exception ex) {
-                Logging.Log(this, ex.StackTrace, LoggingType.logOnlyFile);
+                Logging.Log(this, ex.StackTrace, LoggingType.Debug);
                 return null;
             }
         }
@@ -739,7 +739,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return p;
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
+                Logging.Log(this, e.StackTrace, LoggingType.Debug);
                 return null;
             }
         }
@@ -769,7 +769,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return node;
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
+                Logging.Log(this, e.StackTrace, LoggingType.Debug);
                 return null;
             }
         }

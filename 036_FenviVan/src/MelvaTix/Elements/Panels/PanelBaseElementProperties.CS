@@ -5,23 +5,16 @@ using System.Windows.Forms;
 using System.Diagnostics;
 using Torvolio.CyCore;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.NcWSFramework;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.BeamTables;
-using Torvolio.CaltaRa.Elements.BuiltInParts;
-using Torvolio.CaltaRa.Enums;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
-using Torvolio.CyMath.CyR2;
-using Torvolio.CyMath.CyR3;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyVisu;
 using FenviVan.MelvaTix.Elements.Beams;
-using FenviVan.MelvaTix.Materials;
 
 
 namespace FenviVan.MelvaTix.Elements.Panels

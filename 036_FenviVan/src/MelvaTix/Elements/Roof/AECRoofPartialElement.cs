@@ -118,7 +118,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.Apply:
+                    case DialogChangeReason.ApplyData:
                         this.ConstructSolidGeometry();
                         this.visualizationObject = this.CreateVisualizationObject();
                         break;

@@ -3,7 +3,6 @@ using System;
 using System.Runtime.Serialization;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Params;
 using Torvolio.CyCore.Text;
 using Torvolio.CyGUI.Base;
 
@@ -55,11 +54,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             switch (nameCase)
             {
-                case TypeNameCase.singular:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strRoofSectionTextSingular");
-                case TypeNameCase.plural:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strRoofSectionTextPlural");
-                case TypeNameCase.genitiv:
+                case TypeNameCase.Genitive:
                     return ResourceHelper.GetString("strRoofSectionTextGenitive");
                 // Other cases fall back to the generic name of the base class.
                 default:

@@ -6,9 +6,6 @@ using System.Reflection;
 using System.Runtime.Serialization;
 using FenviVan.MelvaTix.Elements;
 using FenviVan.MelvaTix.Elements.Common;
-using FenviVan.MelvaTix.Elements.Layer;
-using FenviVan.MelvaTix.Elements.Opening;
-using FenviVan.MelvaTix.GUI;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Layer;
@@ -17,8 +14,6 @@ using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Document;
-using Torvolio.CyCore.Document.PropBag;
-using Torvolio.CyCore.Extensions;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.UndoRedo;
@@ -78,7 +73,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 if (objectDocument != null && objectDocument.DocUndoManager != null)
                 {
                     var text = GetTypeName(TypeNameCase.Undefined);
-                    objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Update, text);
+                    objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, text);
                     objectDocument.DocUndoManager.AddElement(undoRoofShape);
                     return;
                 }
@@ -274,7 +269,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             if (reason != TreeMutationReason.CopyElement)
             {
-                if (reason == TreeMutationReason.Insert)
+                if (reason == TreeMutationReason.Inserted)
                 {
                     SetSectionCoordinates(FindParent(typeof(BaseRoofSection)) as BaseRoofSection);
                     Tree.SetGetUpdateDataDelegate = this;
@@ -702,7 +697,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 // The whole roof is recorded for undo before any change, because inserting the
                 // dormer cuts the roof surfaces.
-                var treeUndoEntry = new TreeUndoEntry(Document, UndoManager.UndoType.Update, ResourceHelper.GetString("strInsertDormer"));
+                var treeUndoEntry = new TreeUndoEntry(Document, UndoManager.UndoType.Changed, ResourceHelper.GetString("strInsertDormer"));
                 treeUndoEntry.AddUndoElement(baseRoofShape);
                 treeUndoEntry.CloseEntry();
                 ParentSection = baseSection;

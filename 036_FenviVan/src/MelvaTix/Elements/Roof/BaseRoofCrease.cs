@@ -18,7 +18,6 @@ namespace FenviVan.MelvaTix.Elements.Roof
 	using Torvolio.CyMath.Collections;
 	using Torvolio.CaltaRa.Collections;
 	
-	using Torvolio.CaltaRa.Save;
 	using Torvolio.CaltaRa.Elements;
 	using Torvolio.CaltaRa.Elements.Roof;
 	using Torvolio.CaltaRa.Materials;

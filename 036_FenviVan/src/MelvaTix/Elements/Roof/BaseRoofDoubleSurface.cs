@@ -4,7 +4,6 @@ using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.CyRoof;
 using Torvolio.CyNcStruct;
-using Torvolio.PrilaZo.Mapping;
 using Torvolio.CyMath.Collections;
 using FenviVan.MelvaTix.Elements.Beams;
 using Torvolio.CaltaRa;

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.Runtime.Serialization;
 
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Layers;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Hatchures;
@@ -14,24 +13,16 @@ using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.PropertyObjects;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Struct;
-using Torvolio.CyMath.SurfPath;
 using Torvolio.CyRoof;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
-using Torvolio.CyVisu.Protos;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Res;
-using Torvolio.CyVisu.Visualization.Extensions.Geometry;
-using Torvolio.CyVisu.Visualization.Internal.Scene;
 using FenviVan.MelvaTix.IxreTia;
 using FenviVan.MelvaTix.Elements.Common;
-using FenviVan.MelvaTix.Elements.RoofFoot;
 using FenviVan.MelvaTix.Tools;
 
 namespace FenviVan.MelvaTix.Elements.Roof {
@@ -118,7 +109,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
          if ((object)owner != null) {
             if ((object)this.objectDocument != null && (object)this.objectDocument.DocUndoManager != null) {
                string name = ResourceHelper.GetString("mnuSelectChangeRoofDragging");
-               this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Update, name);
+               this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, name);
                this.objectDocument.DocUndoManager.AddElement(owner);
             }
          }
@@ -312,7 +303,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
                dragg.Parent = parentCrease;
                if (System.Windows.Forms.DialogResult.OK == dragg.ShowDialog(Torvolio.CyCore.Application.MDIParent as System.Windows.Forms.IWin32Window)) {
                   parentCrease.InitDelegates(TreeMutationReason.Fill);
-                  parentCrease.InsertBough(dragg, Document.UndoMode.CreateUndoRedoElement);
+                  parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
                   return true;
                }
                else {
@@ -362,7 +353,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
                dragg.multiTool3D = null;
                dragg.Parent = parentCrease;
                parentCrease.InitDelegates(TreeMutationReason.Fill);
-               parentCrease.InsertBough(dragg, Document.UndoMode.CreateUndoRedoElement);
+               parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
                (parentCrease.FindParent(typeof(BaseRoofShape))as BaseRoofShape).UpdateTree();
                return true;
             }

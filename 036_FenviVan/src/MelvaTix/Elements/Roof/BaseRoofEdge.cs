@@ -1,8 +1,6 @@
 using System;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Layers;
-using Torvolio.CaltaRa.Structures;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Hatchures;
@@ -15,20 +13,13 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Struct;
-using Torvolio.CyMath.SurfPath;
 using Torvolio.CyNcStruct;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Protos;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Res;
-using Torvolio.CyVisu.Visualization.Extensions.Geometry;
-using Torvolio.CyVisu.Visualization.Internal.Scene;
 using FenviVan.MelvaTix.IxreTia;
 using FenviVan.MelvaTix.Elements.Common;
-using FenviVan.MelvaTix.Elements.RoofFoot;
 
 namespace FenviVan.MelvaTix.Elements.Roof {
    /// <summary>

@@ -9,8 +9,6 @@ using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyGUI;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Properties;
-using Torvolio.CaltaRa.Tools;
 using Torvolio.CyRoof;
 
 namespace FenviVan.MelvaTix.Elements.Roof

@@ -4,15 +4,11 @@ using System.Runtime.Serialization;
 using System.Drawing;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.V3D.Solids;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.Struct;
-using Torvolio.CyCore.Render;
 using Torvolio.CyRoof;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Layout;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -20,7 +16,6 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Base;
 using Torvolio.CaltaRa.Elements.Roof;
 using FenviVan.MelvaTix.IxreTia;
 
@@ -95,7 +90,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     // The purlin plumb offset is the ridge beam height minus the default kerf
                     // depth. For example, 0.20 - 0.03 gives 0.17. The same value goes to the
                     // inferior purlin, the ridge purlin and every template purlin of each crease.
-                    double val = dummy.GetWoodDimension(RoofComponentType.RidgeBeam, true) - props.DefaultKerfDepth;
+                    double val = dummy.GetWoodDimension(RoofComponentType.RidgePurlin, true) - props.DefaultKerfDepth;
                     section.InferiorPurlin.PlumbDis = val;
                     section.RidgePurlin.PlumbDis = val;
 
@@ -232,7 +227,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception ee)
             {
-                Logging.Log(this, ee.StackTrace, LoggingType.eTrace);
+                Logging.Log(this, ee.StackTrace, LoggingType.Debug);
             }
         }
 
@@ -301,7 +296,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch
             {
-                Logging.Log(null, "BaseRoofSection.Insert2DRepCreateSectionLine", LoggingType.eTrace);
+                Logging.Log(null, "BaseRoofSection.Insert2DRepCreateSectionLine", LoggingType.Debug);
             }
         }
 
@@ -335,7 +330,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception e)
             {
-                Logging.Log(this, e.StackTrace, LoggingType.eTrace);
+                Logging.Log(this, e.StackTrace, LoggingType.Debug);
             }
         }
 
@@ -519,7 +514,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception e)
             {
-                Logging.Log(this, e.StackTrace, LoggingType.eTrace);
+                Logging.Log(this, e.StackTrace, LoggingType.Debug);
                 return false;
             }
         }
@@ -626,7 +621,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception e)
             {
-                Logging.Log(this, e.StackTrace, LoggingType.eTrace);
+                Logging.Log(this, e.StackTrace, LoggingType.Debug);
             }
         }
 
@@ -689,7 +684,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 catch (Exception e)
                 {
-                    Logging.Log(this, e.StackTrace, LoggingType.eTrace);
+                    Logging.Log(this, e.StackTrace, LoggingType.Debug);
                     return null;
                 }
             }

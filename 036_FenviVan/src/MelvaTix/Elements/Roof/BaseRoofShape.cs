@@ -9,7 +9,6 @@ using FenviVan.MelvaTix;
 using FenviVan.MelvaTix.IxreTia;
 using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Common;
-using FenviVan.MelvaTix.Elements.Openings;
 using FenviVan.MelvaTix.Elements.Roof.Cladding;
 using FenviVan.MelvaTix.Resources;
 using Torvolio.CaltaRa;
@@ -94,7 +93,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             Poly2 purePoly2 = inputPolygon.Flatten(Util.AxisType.XY);
             // Sections are built one per edge and expect counter-clockwise order, so a clockwise
             // outline is reversed before the structure is created.
-            if (purePoly2.Winding == Util.WindingRule.Clock)
+            if (purePoly2.Winding == Util.WindingRule.Clockwise)
             {
                 purePoly2.Points.Reverse();
             }
@@ -2163,15 +2162,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             // Translate, rotate, mirror and transform are allowed; all other modifications are
             // refused.
-            if (modification.AnyFlagsSet(Modifications.eModifyTranslate))
+            if (modification.AnyFlagsSet(Modifications.Move))
             {
                 return true;
             }
-            if (modification.AnyFlagsSet(Modifications.eModifyRotate | Modifications.eModifyMirror))
+            if (modification.AnyFlagsSet(Modifications.Rotate | Modifications.Mirror))
             {
                 return true;
             }
-            if (modification.AnyFlagsSet(Modifications.eModifyTransform))
+            if (modification.AnyFlagsSet(Modifications.Transform))
             {
                 return true;
             }
@@ -2268,7 +2267,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             outline.Transform(mirrorMatrix);
             // Mirroring reverses the winding, which is set back to counter-clockwise; the point
             // order shifts, so section i now starts at the last point and the index wraps around.
-            outline.Winding = Util.WindingRule.CounterClock; // must be counterclock wise
+            outline.Winding = Util.WindingRule.CounterClockwise; // must be counterclock wise
             int srcIndex = outline.PointCount - 1;
             int destIndex = 0;
 
@@ -2316,7 +2315,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             ConstructSolidGeometryEx(true, false);
 
             object updateData = this.GetUpdateData(TreeMutationReason.REQUEST_FROM_BEAM);
-            this.UpdateTree(Document.UndoMode.eDisableUndo, updateData, false, true, false);
+            this.UpdateTree(Document.UndoMode.None, updateData, false, true, false);
         }
 
 
@@ -2386,7 +2385,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
             }
 
-            UpdateTree(Document.UndoMode.eDisableUndo, this, false, true, false);
+            UpdateTree(Document.UndoMode.None, this, false, true, false);
         }
 
         public void FireBaseObjectModifiedEventObjectChanged()
@@ -3641,7 +3640,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 !eventArgs.Reactive)
             {
                 // Only direct chimney value changes trigger an update, not reactive ones.
-                UpdateBough(this, Document.UndoMode.eDisableUndo);
+                UpdateBough(this, Document.UndoMode.None);
             }
         }
 
@@ -4165,7 +4164,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         }
                         else 
                         {
-                            this.UpdateBough(this, Document.UndoMode.eDisableUndo);
+                            this.UpdateBough(this, Document.UndoMode.None);
                         }
                     }
                 }

@@ -6,9 +6,7 @@ using System.Runtime.Serialization;
 using System.Windows.Forms;
 
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Construct;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Beams;
 using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Materials;
@@ -23,23 +21,17 @@ using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.GeomOps;
-using Torvolio.CyMath.Geo3D.Intersect;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.IEnergetic;
 using Torvolio.CyRoof;
 using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu.Public;
 using FenviVan.MelvaTix.IxreTia;
-using FenviVan.MelvaTix.Construct;
 using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.Elements.Roof.Cladding;
-using FenviVan.MelvaTix.Materials;
 using FenviVan.MelvaTix.Resources;
-using FenviVan.MelvaTix.Vis;
 using Application = Torvolio.CyCore.Application;
 
 namespace FenviVan.MelvaTix.Elements.Roof
@@ -339,7 +331,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			if (!p.IsFreeTimberWork)
 			{
 				FenviVan.MelvaTix.IxreTia.Crease defaultCrease = p.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
-				bool ct = defaultCrease.IsComponentUsed(RoofComponentType.eCollarBeam);
+				bool ct = defaultCrease.IsComponentUsed(RoofComponentType.CollarBeam);
 
 				foreach (BaseRoofSection section in this.FindChildren(typeof(BaseRoofSection), true))
 				{
@@ -400,8 +392,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
 							cBeam.LapDepth = 0.0;
 							cBeam.PurlinIndex = 0;
 							cBeam.SupportHeight = defaultCrease.CollarBeamHeightBE;
-							cBeam.Width = defaultCrease.GetWoodDimension(RoofComponentType.eCollarBeam, false);
-							cBeam.Height = defaultCrease.GetWoodDimension(RoofComponentType.eCollarBeam, true);
+							cBeam.Width = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, false);
+							cBeam.Height = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, true);
 						}
 					}
 				}
@@ -534,11 +526,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				LineProperties lp = new LineProperties();
 
 				lp.LineColor = Color.DarkSeaGreen;
-				lp.PenStyle = PenStyle.DOT_LINE;
+				lp.PenStyle = PenStyle.Dot;
 
 				foreach (RoofSection rs in props.RoofSections)
 				{
-					viewMan.InsertLineSegment(this, rs.ReferenceEdge.p1, rs.ReferenceEdge.p2, lp, V2DObjectBehaviorFlags.eMovable | V2DObjectBehaviorFlags.eSelectable | V2DObjectBehaviorFlags.eConstructedBy);
+					viewMan.InsertLineSegment(this, rs.ReferenceEdge.p1, rs.ReferenceEdge.p2, lp, V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.eConstructedBy);
 				}
 			}
 		}

@@ -9,7 +9,6 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Common;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;

@@ -285,7 +285,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 				catch (Exception ex)
 				{
-					Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
+					Logging.Log(null, ex.StackTrace, LoggingType.Debug);
 				}
 
 				return;
@@ -328,7 +328,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 				catch (Exception ex)
 				{
-					Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
+					Logging.Log(null, ex.StackTrace, LoggingType.Debug);
 				}
 				return;
 			}
@@ -534,13 +534,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					}
 					catch (Exception ex)
 					{
-						Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
+						Logging.Log(null, ex.StackTrace, LoggingType.Debug);
 					}
 				}
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
+				Logging.Log(null, ex.StackTrace, LoggingType.Debug);
 			}
 
 		}
@@ -577,7 +577,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
+				Logging.Log(null, ex.StackTrace, LoggingType.Debug);
 			}
 		}
 		#region ICyDialogDefaultsProvider Members

@@ -1,6 +1,5 @@
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Window.Node.Layer;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Hatchures;

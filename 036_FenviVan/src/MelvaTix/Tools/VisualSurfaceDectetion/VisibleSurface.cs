@@ -8,14 +8,10 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Data;
 using Torvolio.CyCore.Guides;
-using Torvolio.CyCore.Display.EngineerRenderer;
 
 
 using FenviVan.MelvaTix.Elements.Beams;
-using FenviVan.MelvaTix.Project;
-using FenviVan.MelvaTix.Data.Enums;
 using Torvolio.CyRoof;
 
 namespace FenviVan.MelvaTix.Tools.VisualSurfaceDectetion
@@ -91,7 +87,7 @@ public VisibleSurface(Object parentObject, Poly3Ex conturs)
                 foreach (Poly2 item in poly2List)
                 {
                     item.Closed = true;
-                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.POSITIVE)
+                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.Positive)
                     {
                         item.RemoveUnnecessaryPoints();
                         if (item.Points.Count > 2)

@@ -10,7 +10,7 @@ using Torvolio.CyNcStruct.Solids;
 using Torvolio.CyCore.Tools;
 using Torvolio.PrilaZo;
 
-namespace FenviVan.RennotraCAM.NcStruct.Solids
+namespace FenviVan.MiviLio.NcStruct.Solids
 {
     /// <summary>
     /// Cutting body for a brace shoulder, swept along X from a profile in the Y-Z plane at x = -LX.

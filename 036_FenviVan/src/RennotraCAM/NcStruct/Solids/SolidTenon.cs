@@ -5,7 +5,7 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Solids;
 
-namespace FenviVan.RennotraCAM.NcStruct.Solids
+namespace FenviVan.MiviLio.NcStruct.Solids
 {
     /// <summary>
     /// Tenon cutting body: a rectangle, circle or slot with rounded ends, swept along Z.

@@ -6,7 +6,7 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Solids;
 
-namespace FenviVan.RennotraCAM.NcStruct.Solids
+namespace FenviVan.MiviLio.NcStruct.Solids
 {
     /// <summary>
     /// Cylinder cutting body along Z with a regular polygon section.

@@ -51,7 +51,7 @@ namespace Torvolio.CaltaRa.Mirror
 							foreach (Torvolio.CaltaRa.Elements.IAECElement child in aECElement.Children)
 							{
 								AECElement aECElement3 = (AECElement)((ICloneable)child).Clone();
-								aECElement2.AddChildElement(aECElement3, visualize: false);
+								aECElement2.AddChildElement(aECElement3, undoRedo: false);
 								baseObjectCollList.Add(aECElement3);
 							}
 						}
@@ -61,7 +61,7 @@ namespace Torvolio.CaltaRa.Mirror
 					{
 						// The mirrored copies, including children, go to the copy buffer and are
 						// not inserted into the document.
-						document.MirrorObjects(baseObjectCollList, center, Axis, mirrorCopy: true);
+						document.MirrorObjects(baseObjectCollList, center, Axis, createUndoEntry: false);
 						Torvolio.CyCore.Application.CopyBuffer.Clear();
 						Torvolio.CyCore.Application.CopyBuffer.AddRange(baseObjectCollList);
 					}
@@ -70,7 +70,7 @@ namespace Torvolio.CaltaRa.Mirror
 						// Only the top-level clones are mirrored here. Solids are then rebuilt for
 						// every clone, including children, before all of them are inserted on the
 						// first object's foil.
-						document.MirrorObjects(baseObjectCollList2, center, Axis, mirrorCopy: false);
+						document.MirrorObjects(baseObjectCollList2, center, Axis, createUndoEntry: false);
 						foreach (BaseObject item in baseObjectCollList)
 						{
 							if (item is BConstructionalElement bConstructionalElement)

@@ -72,7 +72,7 @@ namespace Torvolio.CaltaRa.Controls
                 BackColor = Color.White
             };
             document = doc;
-            viewMan = new ViewManTopView(document);
+            viewMan = new ViewManTopView(document, null);
             activeView = new BView2D(dummyView, document, "Dummy", new WorkingPlane("DefaultWorkingPlane"), Torvolio.CyCore.Views.View2DProperties.CreateDefaultPropertiesList("View2DPanel", viewMan));
             dummyView.Document = document;
             dummyView.ActiveFoil = activeView;
@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Controls
                 {
                     BackColor = Color.White
                 };
-                document = new Document(true);
+                document = new Document();
 
                 if (documentName != null)
                 {
@@ -140,7 +140,7 @@ namespace Torvolio.CaltaRa.Controls
 
                 dummyView.Document = document;
 
-                viewMan = new ViewManTopView(document);
+                viewMan = new ViewManTopView(document, null);
                 activeView = new BView2D(dummyView, document, "Dummy", new WorkingPlane("PlanRecognition"), Torvolio.CyCore.Views.View2DProperties.CreateDefaultPropertiesList("View2DPanel", viewMan));
                 dummyView.ActiveFoil = activeView;
 
@@ -183,7 +183,7 @@ namespace Torvolio.CaltaRa.Controls
                     // form is used only when that read reports failure.
                     if (!props.ReadDefaults(new CyDialogDefaultsEventArgs(props, false)))
                     {
-                        props.ReadDefaults(new CyDialogDefaultsEventArgs(props));
+                        props.ReadDefaults(new CyDialogDefaultsEventArgs(props, true));
                     }
                     props.ObjectName = ResourceHelper.GetString("strDefaultStoryName");
                     // The storey is placed at the building's base level.
@@ -269,11 +269,13 @@ namespace Torvolio.CaltaRa.Controls
         public BFoil ActiveFoil
         {
             get { return viewMap.ViewFoil; }
+            set { viewMap.ActiveFoil = value; }
         }
 
         public IViewMap ViewMap
         {
             get => viewMap;
+            set => viewMap = value as ViewMap2D;
         }
 
         public ViewMap2D ViewMap2D
@@ -328,14 +330,14 @@ namespace Torvolio.CaltaRa.Controls
                 if (section != null && section.SectionData != null)
                 {
                     var sectionLine = section.SectionData.TotalSectionLine;
-                    ViewMap.InitViewMap(sectionLine.p1, sectionLine.p2);
+                    viewMap.InitViewMap(sectionLine.p1, sectionLine.p2);
                     return;
                 }
-                ViewMap.InitViewMap(new Vector3(-1, -1, -1), new Vector3(7, 7, 7));
+                viewMap.InitViewMap(new Vector3(-1, -1, -1), new Vector3(7, 7, 7));
                 return;
             }
 
-            ViewMap.InitViewMap(new Vector3(-1, -1, 0), new Vector3(7, 7, 0));
+            viewMap.InitViewMap(new Vector3(-1, -1, 0), new Vector3(7, 7, 0));
         }
 
         private void ConstructionView2D_Activated(object sender, System.EventArgs e)
@@ -516,7 +518,7 @@ namespace Torvolio.CaltaRa.Controls
         {
             // The view map handles the release before PreviewMouseUp subscribers see it. No
             // repaint follows here.
-            viewMap.OnMouseUp(sender, e);
+            viewMap.OnMouseUp(sender, e, null);
             if (PreviewMouseUp != null)
                 PreviewMouseUp(this, e);
         }

@@ -2644,7 +2644,7 @@ namespace Torvolio.CaltaRa.Elements
 	    Line2 line1 = new Line2(measureLine);
 	    // Negative extension pulls both ends in by zugabe.
 	    line1.Extend(-zugabe, -zugabe); 
-      viewMan.InsertLineSegment(this, line1.p1, line1.p2, measureLineProps, V2DObjectBehaviorFlags.DefaultFlags, drawingPriority, true);
+      viewMan.InsertLineSegment(this, line1.p1, line1.p2, measureLineProps, V2DObjectBehaviorFlags.DefaultFlags, drawingPriority);
 	    pointlist.Add(line1);
 
 	    //.. Einfügen der Linie1 an der Startkoordinate der Bemaßungslinie
@@ -2654,7 +2654,7 @@ namespace Torvolio.CaltaRa.Elements
 	    line2.Extend(-zugabe, -(line2.Length - (-zugabe)));
 	    line2.Rotate(line2.CreateCollinearPoint(line2.Length / 2), Math.PI / 2);
 
-      viewMan.InsertLineSegment(this, line2.p1, line2.p2, fillProps, V2DObjectBehaviorFlags.DefaultFlags, drawingPriority, true); // Verlänerungslinie1
+      viewMan.InsertLineSegment(this, line2.p1, line2.p2, fillProps, V2DObjectBehaviorFlags.DefaultFlags, drawingPriority); // Verlänerungslinie1
 	    pointlist.Add(line2);
 
 	    //.. Einfügen der Linie2 am ende der Bemaßungslinie
@@ -2662,7 +2662,7 @@ namespace Torvolio.CaltaRa.Elements
 	    // This is the same stub at the end of the line, turned into the end tick.
 	    line3.Extend(-(line3.Length - zugabe), +zugabe);
 	    line3.Rotate(line3.CreateCollinearPoint(line3.Length / 2), Math.PI / 2);
-      viewMan.InsertLineSegment(this, line3.p1, line3.p2, fillProps, V2DObjectBehaviorFlags.DefaultFlags, drawingPriority, true); // Verlänerungslinie2
+      viewMan.InsertLineSegment(this, line3.p1, line3.p2, fillProps, V2DObjectBehaviorFlags.DefaultFlags, drawingPriority); // Verlänerungslinie2
 	    pointlist.Add(line3);
 
 	    // Die Endpunkte für die Pfeile berechnen	  

@@ -122,7 +122,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			// A cut-out cannot be copied, pasted, moved or turned on its own; all other changes
 			// are allowed.
-			if (FlagSet.AnyFlagsSet(modification, Modifications.Copy | Modifications.Copy |
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Copy |
 												  Modifications.Move | Modifications.RotateZ))
 			{
 				return false;

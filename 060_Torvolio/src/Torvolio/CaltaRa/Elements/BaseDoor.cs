@@ -125,7 +125,7 @@ namespace Torvolio.CaltaRa.Elements
             SetInsertionParent(null);
 
             // if inserted into element, set the symbol type to "Object Symbol"
-            OpeningRepresentationProperties prorep = DoorRepresentationProps;
+            DoorRepresentationProperties prorep = DoorRepresentationProps;
             if (prorep != null)
             {
                 // A door that brings its own plan symbol is drawn with that symbol. If it has
@@ -236,9 +236,8 @@ namespace Torvolio.CaltaRa.Elements
             if (FlagSet.AnyFlagsSet(
                 modification,
                 Modifications.Transform |
-                Modifications.Transform |
                 Modifications.Scale |
-                Modifications.Transform))
+                Modifications.MoveVertex))
             {
                 // Doors follow their wall, so free 3D transforms, scaling and direct geometry
                 // edits are refused. Everything else is allowed.
@@ -355,8 +354,8 @@ namespace Torvolio.CaltaRa.Elements
             {
                 case DialogChangeReason.NonVisualParamChanged:
                     // Solids are rebuilt only when the update level is at least
-                    // ChangePropertiesSecure. Lower levels just re-place the existing geometry.
-                    UpdateDoor(false, eventArgs.EventArgs.UpdateLevel >= Modifications.AssignProperties, false);
+                    // 300 (medium). Lower levels just re-place the existing geometry.
+                    UpdateDoor(false, eventArgs.EventArgs.UpdateLevel >= 300, false);
                     break;
 
                 case DialogChangeReason.VisualHelperChanged:
@@ -891,7 +890,7 @@ namespace Torvolio.CaltaRa.Elements
 
             // if there are no properties or no 2D representation defined,
             // do not create a representation
-            if (doorProps == null || doorRepProps == null || doorRepProps.DefaultRepresentationType == DefaultRepresentationType.None)
+            if (doorProps == null || doorRepProps == null || doorRepProps.DefaultRepresentationType == DoorRepresentationProperties.DoorRepresentationType.None)
                 return topView2DRep;
 
             // prepare values
@@ -984,7 +983,7 @@ namespace Torvolio.CaltaRa.Elements
                 doorOffset = rightOffset - (rightSidePartOffset + 0.5 * doorWidth);
 
             // now create and insert in every case door representation
-            if (doorRepProps.PredefinedRepresentation != OpeningPredefinedRepresentationType.None)
+            if (doorRepProps.PredefinedRepresentation != PredefinedRepresentationType.Default)
             {
                 DrawDoorPredefinedRepresentation(topView2DRep, topViewPoly, doorOffset, doorWidth,
                     doorRepProps.PredefinedRepresentation, lineProps, doorProps.LeftHinge,

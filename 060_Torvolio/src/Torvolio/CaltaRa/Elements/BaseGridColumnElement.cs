@@ -111,7 +111,7 @@ namespace Torvolio.CaltaRa.Elements {
             profilePoly.Translate(0, 0, DefaultOpeningExtrudeFaces + offset);
 
             Vector3 cross = new Vector3(0, 0, DefaultOpeningExtrudeFaces);
-            solid.Sweep(profilePoly, cross, FieldSideTransform.NoTrans_FixedRotation, FieldSideTransform.AxisScaling, FieldSideTransform.FixedShift);
+            solid.Sweep(profilePoly, cross, 0, 0, 1);
 
             // Without a BaseGridElement parent, the field array's parent transform is used
             // instead.
@@ -135,14 +135,14 @@ namespace Torvolio.CaltaRa.Elements {
                     // The profile is scaled, turned 90 degrees about x, moved to the line start,
                     // and raised by its flat width plus the offsets. It is then swept along y for
                     // the line length.
-                    poly.Rotate(poly.GetCenter(), Vector3.unitX, Bool.HalfPI);
+                    poly.Rotate(poly.GetCenter(), Vector3.unitX, Math.PI / 2);
                     poly.Translate(line.p1);
                     poly.Translate(0, 0, poly.FlatWidth);
                     poly.Translate(properties.ProfileOffset.x, properties.ProfileOffset.y, properties.ProfileOffset.z + offset);
 
                     solid = new Solid();
                         
-                    solid.Sweep(poly, new Vector3(0, line.Length, 0), FieldSideTransform.Rotate_0, FieldSideTransform.AxisScaling, FieldSideTransform.FixedShift);
+                    solid.Sweep(poly, new Vector3(0, line.Length, 0), 1, 1, 1);
                     solid.Transform(grid == null ? fieldArray.Parent.Transformation.Matrix : grid.Transformation.Matrix);
                     solids.Add(solid);
                 }

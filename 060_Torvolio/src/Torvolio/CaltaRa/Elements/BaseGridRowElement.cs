@@ -78,14 +78,6 @@ namespace Torvolio.CaltaRa.Elements
 	 base.ConstructSolidGeometry();
 
 	 // create solid row marker geometries
-	 // 0. visuMarkerObject
-	 if (visualizationMarkerObjects.Count < 1)
-	 {
-	    ISceneNode visuMarkerObject = createMarkerVisualizationObject();
-	    visuMarkerObject.Selectable = true;
-	    visualizationMarkerObjects.Add(visuMarkerObject);
-	 }
-
 	 // 1.create solid 
 	 Solid s = new Solid();
 	 // 2.create sweep poly

@@ -223,8 +223,6 @@ namespace Torvolio.CaltaRa.Elements
 			// from Width and Height and would not follow them.
 			if (FlagSet.AnyFlagsSet(modification,
 									Modifications.Mirror |
-									Modifications.MirrorByPlane |
-									Modifications.Mirror |
 									Modifications.Scale))
 			{
 				return false;
@@ -303,7 +301,7 @@ namespace Torvolio.CaltaRa.Elements
 						foreach (Poly3Ex polyEx in openingPolys)
 						{
 							viewMan.InsertPoly3Ex(this, polyEx, prop.TopViewLineProps, prop.TopViewFillProps,
-								V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.ObjectTransformable);
+								V2DObjectBehaviorFlags.VisibleChangable | V2DObjectBehaviorFlags.ObjectTransformable);
 						}
 					}
 				}

@@ -210,7 +210,7 @@ namespace Torvolio.CaltaRa.Elements
 					// immediately.
 					case Torvolio.CyCore.BaseObjectEventDescription.ObjectDocRemoved:
 					case Torvolio.CyCore.BaseObjectEventDescription.ObjectUpdated:
-						base.Document.ViewManRemove(this, bImmed: true);
+						base.Document.ViewManRemove(this, updateOnly: true);
 						return;
 					case Torvolio.CyCore.BaseObjectEventDescription.ObjectDocInserted:
 					case Torvolio.CyCore.BaseObjectEventDescription.Modified:

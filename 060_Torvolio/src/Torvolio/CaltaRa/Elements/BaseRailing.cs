@@ -941,7 +941,7 @@ namespace Torvolio.CaltaRa.Elements
 
                             Vector2 fMid = polyboxbase.GetCenter();
                             Vector2 fp3 = new Vector2(
-                                new Line2(centerLine).PerpendicularPoint(fMid + (props.PoleOffset)));
+                                new Line2(centerLine).PerpendicularPoint(fMid + new Vector2(props.PoleOffset, props.PoleOffset)));
                             Vector2 pd = new Vector2(centerLine.GetDirection(true));
 
                             Vector3 tmmm = new Vector3(fp3.AddedToPoint(segment.Pole.Size.y / 2 + segment.Pole.BaseSize.z,

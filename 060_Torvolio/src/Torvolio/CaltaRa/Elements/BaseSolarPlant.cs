@@ -273,7 +273,7 @@ namespace Torvolio.CaltaRa.Elements
 						foreach (Poly3Ex element in elements) element.Transform(matrix);
 						viewMan.InsertPoly3ExList(this, elements, plantProps.ElementLineProps, plantProps.ElementFillProps, V2DObjectBehaviorFlags.Default);
 					}
-					MountingResult mountingResult = plantProps.MountingResult;
+					RoofMountingResult mountingResult = plantProps.MountingResult;
 					Line3List profileAxes = new Line3List(mountingResult.ProfileAxesH.Count + mountingResult.ProfileAxesV.Count + mountingResult.ProfileAxesHLower.Count);
 					profileAxes.AddRange(mountingResult.ProfileAxesH.Copy());
 					profileAxes.AddRange(mountingResult.ProfileAxesHLower.Copy());
@@ -294,7 +294,8 @@ namespace Torvolio.CaltaRa.Elements
 					{
 						Line2List symbol = callout.Copy();
 						Vector3 pos = anchorPosition.Transformed(matrix);
-						symbol.Translate(new Vector2(viewMan.WCtoViewManC(pos)));
+						Vector2 symbolPos = new Vector2(viewMan.WCtoViewManC(pos));
+						symbol.Translate(symbolPos.x, symbolPos.y);
 						anchorLines.AddRange(symbol);
 					}
 					if (anchorLines.Count > 0)
@@ -1293,7 +1294,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			if (parentRoofCrease == null) return;
 			rafterAxes.Clear();
-			if ((ExtendedProps != null) && (ExtendedProps.MountingType == MountingPointType.Rafter))
+			if ((ExtendedProps != null) && (ExtendedProps.MountingType == eRoofCreaseAxisType.rafter))
 			{
 				rafterAxes.AddRange(parentRoofCrease.GetFasteningLines(ExtendedProps.MountingType));
 				// If the crease reports no fastening lines for rafter mounting, the lines fall
@@ -1323,7 +1324,7 @@ namespace Torvolio.CaltaRa.Elements
 			ret.PostConcat(transformation.Matrix);
 			// The half depth comes from PanelProps even when different properties are passed in.
 			double depthOffset = addHalfPanelDepth ? 0.5 * PanelProps.Depth : 0.0;
-			if (roofPanelProps.PositionType == PanelPositionType.OnTopOfRoof) depthOffset += parentDepthOffset;
+			if (roofPanelProps.PositionType == BaseRoofPanelProperties.RoofPanelPositionType.OnCladding) depthOffset += parentDepthOffset;
 			if (addDepthOffset) depthOffset += roofPanelProps.DepthOffset;
 			Vector3 offset = refNormal * -depthOffset;
 			ret.PostTranslate(offset);

@@ -1023,7 +1023,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     }
 
     /// <summary>
-    /// Creates a new <see cref="ToolStraightSection"/> for the wall.
+    /// Creates a new straight section (<see cref="Torvolio.CyCore.Sections.BSection"/>) for the wall.
     /// </summary>
     /// <param name="sender">Sender</param>
     /// <param name="e">Event args</param>
@@ -1062,7 +1062,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
             return;
         }
 
-        ToolStraightSection.CreateAndInsertSection(topView[0].View, pt, null,
+        objectDocument.Insert(new Torvolio.CyCore.Sections.BSection(objectDocument, pt[0], pt[1], null), topView.View.ActiveFoil,
                                                    ResourceHelper.GetString("mnuCreateWallSection"));
     }
 

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
+using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
@@ -47,7 +48,7 @@ namespace Torvolio.CaltaRa.Elements
             foreach (Object o in propsList)
             {
                 BaseProperties props = o as BaseProperties;
-                if (props != null && props.BaseObjectType == windowType && props.BaseObjectSubType == (int)ObjectSubType.Standard)
+                if (props != null && props.BaseObjectType == windowType && props.BaseObjectSubType == 0)
                 {
                     // A preview shares the caller's property objects. A real window clones them so
                     // later edits do not change the defaults.
@@ -103,7 +104,7 @@ namespace Torvolio.CaltaRa.Elements
             if (this.elementSymbol != null && representationProps != null)
             {
                 // Use this object's symbol, prefer this representation
-                representationProps.RepresentationType = Openings.OpeningRepresentationType.ObjectSymbol;
+                representationProps.RepresentationType = OpeningRepresentationType.ObjectSymbol;
             }
         }
 
@@ -147,7 +148,7 @@ namespace Torvolio.CaltaRa.Elements
             // Older serialized windows may lack additional element properties, and the default set
             // is added so later code can expect them to be present.
             if (this.AdditionalElementsProps == null)
-                this.Properties.Add(new Openings.AdditionalElementsProperties(GetType(), (int)ObjectSubType.Standard));
+                this.Properties.Add(new Openings.AdditionalElementsProperties(GetType(), 0));
         }
 
 
@@ -232,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // Windows cannot be stretched or copied by these tools. Placement is handled by the
             // wall constraint below.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Resize | Modifications.Copy | Modifications.Copy | Modifications.Copy))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Resize | Modifications.Copy))
                 return false;
             else
                 return true;
@@ -684,7 +685,7 @@ namespace Torvolio.CaltaRa.Elements
 
             Openings.WindowRepresentationProperties windowReps = this.WindowRepresentationProps;
             // When there is no default representation, an empty list is returned rather than null.
-            if (windowReps == null || windowReps.DefaultRepresentationType == Openings.DefaultRepresentationType.None)
+            if (windowReps == null || windowReps.DefaultRepresentationType == WindowRepresentationProperties.WindowRepresentationType.None)
                 return v2dList;
 
             DrawWindowRepresentation(v2dList, topViewPoly, 0, this.Width,
@@ -760,7 +761,7 @@ namespace Torvolio.CaltaRa.Elements
                     {
                         switch (openingProps.RabbetType)
                         {
-                            case Openings.RabbetType.Outside:
+                            case RabbetType.Outside:
                                 // For an outside rabbet only the part of the rabbet depth beyond
                                 // the element thickness is subtracted. For example, RabbetDepth
                                 // 0.12 and thickness 0.08 subtract 0.04.
@@ -944,7 +945,7 @@ namespace Torvolio.CaltaRa.Elements
             if (representationProps.ShowSillText && sillText == null)
             {
                 // update the WindowText even if the Window geometry has not been updated.
-                TextProperties textProps = new TextProperties(typeof(Openings.BSillText), (int)ObjectSubType.Standard);
+                TextProperties textProps = new TextProperties(typeof(Openings.BSillText), 0);
 
                 textProps.ReadDefaults(new CyDialogDefaultsEventArgs(textProps, false));
 

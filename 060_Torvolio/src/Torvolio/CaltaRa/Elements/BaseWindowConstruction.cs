@@ -47,7 +47,7 @@ namespace Torvolio.CaltaRa.Elements
 			foreach (object propObj in propsList)
 			{
 				BaseProperties props = propObj as BaseProperties;
-				if (props != null && props.BaseObjectType == myType && props.BaseObjectSubType == ObjectSubType.None)
+				if (props != null && props.BaseObjectType == myType && props.BaseObjectSubType == 0)
 					objectProps.Add(previewObject ? props : (BaseProperties) props.Clone());
 			}
 			if (WindowProps != null)
@@ -355,7 +355,7 @@ namespace Torvolio.CaltaRa.Elements
 			CreateVisuSolid();
 			visuGroup = base.GetVisualizationObject();
 			// finaly add shutter (any type) if requested
-			if (additionalElementsProps != null && additionalElementsProps.ShutterType == Openings.ShutterType.Lintel)
+			if (additionalElementsProps != null && additionalElementsProps.ShutterType == ShutterType.Lintel)
 			{
 				Solid shutter = additionalElementsProps.CreateShutterSolid(this, shutterMatID, false);
 				if (shutter != null)
@@ -370,7 +370,7 @@ namespace Torvolio.CaltaRa.Elements
 				visuGroup.AddChild(foldSolid);
 			}
 			UpdateShutter(false);
-			if (AdditionalElementsProps != null && AdditionalElementsProps.ShutterType != Openings.ShutterType.noShutter && loadedShutter != null)
+			if (AdditionalElementsProps != null && AdditionalElementsProps.ShutterType != ShutterType.None && loadedShutter != null)
 				visuGroup.AddChild(loadedShutter);
 			if (windowConstructionProps != null)
 			{

@@ -13,7 +13,6 @@ using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyRoof;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Elements;
 using Torvolio.PrilaZo;
 
 

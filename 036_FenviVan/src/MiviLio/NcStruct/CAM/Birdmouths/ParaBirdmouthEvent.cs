@@ -1,8 +1,6 @@
 using Torvolio.CyMath;
 using FenviVan.MelvaTix;
 using FenviVan.MelvaTix.Elements.Beams;
-using FenviVan.MelvaTix.Elements.Beams.Purlin;
-using FenviVan.MelvaTix.Elements.Beams.Rafter;
 
 namespace FenviVan.MiviLio.NcStruct.CAM.Birdmouths
 {

@@ -2,7 +2,6 @@ using System;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.Data;
 using SolidZylinder = FenviVan.MiviLio.NcStruct.Solids.SolidZylinder;
 
 namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing

@@ -1,4 +1,4 @@
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Birdmouths
+namespace FenviVan.MiviLio.NcStruct.CAM.Birdmouths
 {
 	/// <summary>
 	/// Typ der Platzierung.

@@ -1,7 +1,7 @@
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Solids;
 
-namespace FenviVan.RennotraCAM.NcStruct.CAM.BlockingGroove
+namespace FenviVan.MiviLio.NcStruct.CAM.BlockingGroove
 {
     //==========================================================================
     public class ParaBlockingGroove : Torvolio.CyNcStruct.CAM.CncBasePara

@@ -1,4 +1,4 @@
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Drilling
+namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
 {
 	/// <summary>
 	/// Typ der Platzierung.

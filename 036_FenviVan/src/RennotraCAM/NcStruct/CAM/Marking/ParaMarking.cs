@@ -5,7 +5,7 @@ using FenviVan.MelvaTix.Elements.Beams;
 using Torvolio.CyNcStruct.CAM;
 using FenviVan.MelvaTix;
 
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Marking
+namespace FenviVan.MiviLio.NcStruct.CAM.Marking
 {
     //==========================================================================
     public class ParaMarking : Torvolio.CyNcStruct.CAM.CncBasePara

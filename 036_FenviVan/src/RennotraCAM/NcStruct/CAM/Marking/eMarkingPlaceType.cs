@@ -1,4 +1,4 @@
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Marking
+namespace FenviVan.MiviLio.NcStruct.CAM.Marking
 {
 	/// <summary>
 	/// Typ der Platzierung.

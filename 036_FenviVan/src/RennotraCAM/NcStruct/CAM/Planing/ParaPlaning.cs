@@ -1,7 +1,7 @@
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Solids;
 
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Planing
+namespace FenviVan.MiviLio.NcStruct.CAM.Planing
 {
     //==========================================================================
     public class ParaPlaning : Torvolio.CyNcStruct.CAM.CncBasePara

@@ -2,7 +2,7 @@ using System;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Solids;
 
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Profile
+namespace FenviVan.MiviLio.NcStruct.CAM.Profile
 {
     //==================================================================================
     public class ParaConvexProfile : ParaBaseProfile

@@ -1,13 +1,13 @@
 using System;
 
-using FenviVan.RennotraCAM.NcStruct.Solids;
+using FenviVan.MiviLio.NcStruct.Solids;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyCore;
 using Torvolio.PrilaZo;
 
 
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Shoulders
+namespace FenviVan.MiviLio.NcStruct.CAM.Shoulders
 {
     /// <summary>
     /// Builds the machining node for a brace shoulder with an optional tenon.

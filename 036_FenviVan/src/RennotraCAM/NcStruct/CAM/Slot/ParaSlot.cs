@@ -1,7 +1,7 @@
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Solids;
 
-namespace FenviVan.RennotraCAM.NcStruct.CAM.Slot
+namespace FenviVan.MiviLio.NcStruct.CAM.Slot
 {
     /// <summary>
     /// Builds a single brick, sized by L, B and DSIZE, that is placed on the root itself, with no

@@ -240,7 +240,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
 
         public ISceneNode LoadPreviewObject(string file)
         {
-            ITaggedObject taggedObject = Application.BaseProps.FindBasePropertiesList(typeof(BaseFence), 0);
+            Torvolio.CyCore.Collections.BasePropertiesCollList taggedObject = Application.BaseProps.FindBasePropertiesList(typeof(BaseFence), 0);
 
             BaseFenceProperties prop = null;
             if (taggedObject != null)

@@ -1434,7 +1434,6 @@ namespace Torvolio.CaltaRa.Elements.Grids
 					GridField gridField2 = fields.GridFields[fields.GridFields.Count - 1] as GridField;
 					fields.BorderLines[0] = new Line3(new Vector3(gridField.Center.x - gridField.Width / 2.0, gridField.Center.y - gridField.Height / 2.0, gridField.Center.z), new Vector3(gridField2.Center.x + gridField2.Width / 2.0, gridField2.Center.y - gridField2.Height / 2.0, gridField.Center.z));
 					fields.BorderLines[1] = new Line3(new Vector3(gridField.Center.x - gridField.Width / 2.0, gridField.Center.y + gridField.Height / 2.0, gridField.Center.z), new Vector3(gridField2.Center.x + gridField2.Width / 2.0, gridField2.Center.y + gridField2.Height / 2.0, gridField.Center.z));
-					fields.CalculateFieldBorders();
 				}
 			}
 			for (int j = 0; j < grid.Columns.Count; j++)
@@ -1446,7 +1445,6 @@ namespace Torvolio.CaltaRa.Elements.Grids
 					GridField gridField4 = column.GridFields[column.GridFields.Count - 1] as GridField;
 					column.BorderLines[0] = new Line3(new Vector3(gridField3.Center.x - gridField3.Width / 2.0, gridField3.Center.y - gridField3.Height / 2.0, gridField3.Center.z), new Vector3(gridField4.Center.x - gridField4.Width / 2.0, gridField4.Center.y + gridField4.Height / 2.0, gridField3.Center.z));
 					column.BorderLines[1] = new Line3(new Vector3(gridField3.Center.x + gridField3.Width / 2.0, gridField3.Center.y - gridField3.Height / 2.0, gridField3.Center.z), new Vector3(gridField4.Center.x + gridField4.Width / 2.0, gridField4.Center.y + gridField4.Height / 2.0, gridField3.Center.z));
-					column.CalculateFieldBorders();
 				}
 			}
 		}

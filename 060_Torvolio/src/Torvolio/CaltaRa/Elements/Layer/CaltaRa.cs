@@ -529,6 +529,22 @@ namespace Torvolio.CaltaRa.Elements.Layer
 		}
 
 		/// <summary>
+		/// A picture of the layout's section (<see cref="GetPreviewV2DObjects"/>, drawn like the
+		/// layout preview control): laid out in a preview of viewWidth x viewHeight pixels and
+		/// scaled to width x height.
+		/// </summary>
+		public System.Drawing.Image CreatePreviewImage(int width, int height, bool ignoreRotation, int viewWidth, int viewHeight)
+		{
+			using (Torvolio.CaltaRa.Controls.Layer.LayoutPreview preview = new Torvolio.CaltaRa.Controls.Layer.LayoutPreview())
+			{
+				preview.Size = new System.Drawing.Size(viewWidth, viewHeight);
+				preview.IgnoreRotation = ignoreRotation;
+				preview.LayoutProperties = this;
+				return preview.GetImage(width, height);
+			}
+		}
+
+		/// <summary>
 		/// Reverses the preview layout. The y value is shifted so that the top edge becomes
 		/// Thickness and the bottom edge becomes 0. A layer matches when the position lies strictly
 		/// between its edges, so a point exactly on a boundary returns null.

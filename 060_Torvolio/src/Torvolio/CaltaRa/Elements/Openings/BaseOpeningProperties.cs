@@ -40,7 +40,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		private double dRabbetRight = 1.0 / 16;
 		private double dRabbetBottom;
 		/// <summary>
-		/// Lower bound used by CorrectRabbetDepth, so an inside rabbet keeps at least this depth
+		/// Lower bound used by UpdateParentDepth, so an inside rabbet keeps at least this depth
 		/// and an outside one leaves at least this much of the width.
 		/// </summary>
 		private const double dMinRabbetDepth = 0.001;
@@ -490,7 +490,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		/// Modifies the given contour.
 		/// </summary>
 		/// <param name="contour">Contour in x and y direction.</param>
-		internal void ModifyRabbet(Poly2 contour)
+		internal void ApplyRabbet(Poly2 contour)
 		{
 			// With no edges there is nothing to move.
 			if (contour.EdgeCount < 1)
@@ -536,7 +536,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		/// <param name="horizontal">True if the width is horizontal, false if it is vertical.</param>
 		/// <param name="depth0">Depth of the wall.</param>
 		/// <param name="depth">Depth of the opening.</param>
-		internal void ModifyMitre(Poly2 contour, bool horizontal, double depth0, double depth)
+		internal void ApplyMitreToContour(Poly2 contour, bool horizontal, double depth0, double depth)
 		{
 			// With no edges the outline stays as given.
 			if (contour.EdgeCount < 1)
@@ -598,7 +598,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		/// Modifies the given 3d contour.
 		/// </summary>
 		/// <param name="contour">Contour in x and z direction.</param>
-		internal void ModifyMitre(Poly3 contour)
+		internal void ApplyMitreToTopViewPoly(Poly3 contour)
 		{
 			if (contour.EdgeCount < 1)
 			{
@@ -638,7 +638,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		/// Corrects the rabbet value.
 		/// </summary>
 		/// <param name="width">Current width.</param>
-		internal void CorrectRabbetDepth(double width)
+		internal void UpdateParentDepth(double width)
 		{
 			// Types other than Inside and Outside, such as None, leave the depth untouched.
 			switch (dRabbetType)

@@ -274,7 +274,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         /// Moves every edge that runs right to left (dx &lt; 0) and is horizontal within 0.001 in y
         /// by -offset along its normal; all other edges stay put. An empty polygon returns at once.
         /// </summary>
-        internal static void OffsetLeftwardHorizontalEdges(Poly2 poly, double offset)
+        internal static void ExtendBottomEdge(Poly2 poly, double offset)
         {
             if (poly.EdgeCount < 1) return;
             Line2 edge = new Line2();

@@ -992,7 +992,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         /// presentation unit is switched to oRP's unit, which changes the caller's object. Every
         /// call resets the text modifier, so it describes only the latest string.
         /// </summary>
-        internal string PresentationValueString(double dataValue, OpeningRepresentationProperties oRP, Unit oDataUnit)
+        internal string FormatMeasureValue(double dataValue, OpeningRepresentationProperties oRP, Unit oDataUnit)
         {
             measureTextModifier = null;
             if (!oRP.GlobalUnit)

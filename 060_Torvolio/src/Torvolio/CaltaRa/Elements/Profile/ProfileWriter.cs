@@ -23,7 +23,7 @@ public class ProfileWriter : Writer, ITorvolioWriter
 		: base(1)
 	{
 		SupportedFileTypes.Add(new FileTypeDescription(ResourceHelper.GetString("strProfileFileDescription"), ".profile"));
-		base.WriterOptions.AddDefaultPreviewProperties(showPreview: true, 64, 64);
+		base.WriterOptions.AddDefaultPreviewProperties(withPreview: true, 64, 64);
 		base.WriterOptions.AddPreviewNameProperty("");
 	}
 

@@ -92,7 +92,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                     profile1Poly3.Translate(fieldBorder.p1);
                     // The sweep runs along local +Y over the border length, so the border is
                     // assumed to start at p1 and run upward.
-                    solid.Sweep(profile1Poly3, new Vector3(0, fieldBorder.Length, 0), SweepEndClosureType.None, Straightening.None, SelfIntersection.None);
+                    solid.Sweep(profile1Poly3, new Vector3(0, fieldBorder.Length, 0), 0, 0, 0);
                     this.solids.Add(solid);
                     solid.Transform(this.transformation.Matrix);
                 }

@@ -371,7 +371,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                 window.Rotate(Vector3.zeroVector, Vector3.unitY, Math.PI);
                 window.Rotate(Vector3.zeroVector, Vector3.unitX, Math.PI);
             }
-            _windowSolid.Sweep(window, Vector3.unitZ * FacadeProps.Thickness, SweepEndClosureType.None, Straightening.None, SelfIntersection.None);
+            _windowSolid.Sweep(window, Vector3.unitZ * FacadeProps.Thickness, 0, 0, 0);
             this.transformation.Reset();
             if (_flip)
             {

@@ -93,7 +93,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                     // Centres the profile on Z = 0 after the rotations, so the rail sits centred
                     // in the depth of the facade.
                     profile1Poly3.Translate(0, 0, -profile1Poly3.GetCenter().z);
-                    solid1.Sweep(profile1Poly3, new Vector3(fieldBorder.Length, 0, 0), SweepEndClosureType.StartAndEnd, Straightening.StartAndEnd, SelfIntersection.Resolve);
+                    solid1.Sweep(profile1Poly3, new Vector3(fieldBorder.Length, 0, 0), 1, 1, 1);
                     solids.Add(solid1);
                     // Uses the field array parent's transformation, unlike columns, which use
                     // their own.

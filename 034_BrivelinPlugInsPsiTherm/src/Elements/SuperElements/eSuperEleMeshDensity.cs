@@ -1,4 +1,4 @@
-namespace Brivelin.PlugIns.PsiTherm
+namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
 {
   /// <summary>
   /// The mesh density of a material area (super element) of a detail.

@@ -1,0 +1,123 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using Infragistics.Win.UltraWinStatusBar;
+using Infragistics.Win.UltraWinToolbars;
+using Torvolio.CyCatalog;
+using Torvolio.DalbeNia;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.ZenlaFen.Tests
+{
+    public class StartTests
+    {
+        /// <summary>The program as it is started: Main builds the window, the registration check refuses and the
+        /// program ends without entering the message loop.</summary>
+        [Fact]
+        public void TheStartEndsAtTheRegistrationCheck()
+        {
+            string testDir = Path.GetDirectoryName(typeof(StartTests).Assembly.Location);
+            string exe = Path.GetFullPath(Path.Combine(testDir, "..", "..", "Torvolio.ZenlaFen.exe"));
+            ProcessStartInfo start = new ProcessStartInfo("mono", "\"" + exe + "\"")
+            {
+                UseShellExecute = false,
+                RedirectStandardError = true,
+                WorkingDirectory = Path.GetDirectoryName(exe),
+            };
+            using (Process program = Process.Start(start))
+            {
+                var errors = program.StandardError.ReadToEndAsync();
+                bool ended = program.WaitForExit(240000);
+                if (!ended)
+                    program.Kill();
+                Assert.True(ended, "the program did not end at the registration check");
+                Assert.Equal(0, program.ExitCode);
+                Assert.DoesNotContain("Unhandled", errors.Result);
+            }
+        }
+
+        /// <summary>Behind the check: the start as Main runs it up to the window, the window shown with its menus,
+        /// toolbars, status bar and panels, then File/New opens a document in a 2D view.</summary>
+        [Fact]
+        public void TheMainWindowShowsANewDocumentInA2DView()
+        {
+            Exception failure = null;
+            Thread ui = new Thread(() =>
+            {
+                try { ShowMainWindow(); }
+                catch (Exception e) { failure = e; }
+            });
+            ui.SetApartmentState(ApartmentState.STA);
+            ui.Start();
+            Assert.True(ui.Join(300000), "the main window did not come up");
+            if (failure != null)
+                throw new Exception("the main window failed", failure);
+        }
+
+        static void ShowMainWindow()
+        {
+            // The start as MDIParent.Main runs it before it builds the window.
+            Torvolio.PrilaZo.GlobalConfig.Initialize();
+            Torvolio.PrilaZo.VersionResources.Initialize();
+            Torvolio.PrilaZo.IO.IOManager.Initialize();
+            Torvolio.PrilaZo.GlobalConfig.ReadExeConfigFile();
+            CyApp.Initialize();
+            Torvolio.PrilaZo.Update.UpdateManager.Initialize();
+            SplashScreen.ShowSplashScreen();
+            // The plug-ins (each tested with its own part) are left out: an empty plug-in folder, as the runner's
+            // folder holds none and a load error would stop the start at its message box.
+            string plugIns = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(plugIns);
+            CyApp.PlugInHost.CollectPlugIns(plugIns);
+            CyApp.RegisterCoreBaseObjectTypes();
+            CyApp.RegisterCoreBaseProperties();
+            Torvolio.CyVisu.Public.SceneManager.StartupInitialize();
+            CyApp.OnAppInitialized();
+
+            System.Windows.Forms.Application.EnableVisualStyles();
+            using (MDIParent window = new MDIParent())
+            {
+                window.StartPosition = FormStartPosition.CenterScreen;
+                window.Show();
+                System.Windows.Forms.Application.DoEvents();
+                Assert.Null(SplashScreen.SplashForm);
+
+                List<Control> controls = AllControls(window).ToList();
+                Assert.True(window.Visible && window.IsMdiContainer);
+
+                UltraToolbarsManager toolbars = controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                Assert.True(toolbars.Toolbars.Exists("MainMenubar"));
+                PopupMenuTool fileMenu = (PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["FileMenu"];
+                Assert.True(fileMenu.Tools.Exists("New"));
+                Assert.Contains(toolbars.Toolbars.Cast<UltraToolbar>(), t => t.Visible && t.Key != "MainMenubar");
+
+                Assert.NotEmpty(controls.OfType<UltraStatusBar>().Single().Panels);
+                Assert.True(controls.OfType<Catalog>().Single().Visible);
+                Assert.True(controls.OfType<DocumentViewer>().Single().Visible);
+
+                window.InvokeToolClickEvent("New");
+                System.Windows.Forms.Application.DoEvents();
+
+                View2D view = Assert.Single(window.MdiChildren.OfType<View2D>());
+                Assert.True(view.Visible);
+                Assert.Same(CyApp.ActiveDocument, view.Document);
+                Assert.NotNull(view.ViewMap);
+            }
+        }
+
+        static IEnumerable<Control> AllControls(Control parent)
+        {
+            foreach (Control control in parent.Controls)
+            {
+                yield return control;
+                foreach (Control child in AllControls(control))
+                    yield return child;
+            }
+        }
+    }
+}
