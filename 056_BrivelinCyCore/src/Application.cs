@@ -667,6 +667,19 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// Registers a plug-in's hint or question (<paramref name="text"/> is its wording) under its id in the
+		/// message settings: a message whose state the settings do not hold yet starts with <paramref name="show"/>.
+		/// </summary>
+		public static void RegisterAppMessage(string messageId, string text, bool show)
+		{
+			MessageSettings.StateDictionary states = Settings.Message.MessageStates;
+			if (!System.Linq.Enumerable.Contains(states.Keys, messageId))
+			{
+				states[messageId] = show;
+			}
+		}
+
+		/// <summary>
 		/// Called by the main window at the end of the start: raises <see cref="AppInitialized"/>.
 		/// </summary>
 		public static void OnAppInitialized()

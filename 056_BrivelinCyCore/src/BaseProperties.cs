@@ -130,6 +130,65 @@ namespace Torvolio.CyCore
 			}
 		}
 
+		/// <summary>
+		/// A base properties chunk holding these properties, as the library files (layouts, solid
+		/// constructions) keep them: the length of the serialized data, then the data; null when it
+		/// fails.
+		/// </summary>
+		public Torvolio.PrilaZo.IO.FileChunk CreateFileChunk()
+		{
+			Torvolio.PrilaZo.IO.FileChunk fileChunk = null;
+			try
+			{
+				fileChunk = new Torvolio.PrilaZo.IO.FileChunk(Torvolio.PrilaZo.IO.TorvolioChunkIDs.CYG_CHUNK_ID_BASEPROPS);
+				System.IO.BinaryWriter chunkWriter = fileChunk.OpenWrite();
+				using (System.IO.MemoryStream dataStream = new System.IO.MemoryStream())
+				{
+					Torvolio.PrilaZo.Serialization.Util.DefaultFormatter.Serialize(dataStream, this);
+					chunkWriter.Write((int)dataStream.Length);
+					chunkWriter.Write(dataStream.GetBuffer(), 0, (int)dataStream.Length);
+				}
+				fileChunk.Close();
+				return fileChunk;
+			}
+			catch (Exception e)
+			{
+				Torvolio.PrilaZo.Logging.Log(this, "CreateFileChunk", e.ToString(), Torvolio.PrilaZo.LoggingType.Error);
+				if (fileChunk != null)
+				{
+					fileChunk.Close();
+					fileChunk.Dispose();
+				}
+				return null;
+			}
+		}
+
+		/// <summary>
+		/// The properties a base properties chunk holds (see <see cref="CreateFileChunk"/>); null
+		/// when it cannot be read.
+		/// </summary>
+		public static BaseProperties ReadBasePropertiesChunk(Torvolio.PrilaZo.IO.FileChunk chunk)
+		{
+			try
+			{
+				System.IO.BinaryReader chunkReader = chunk.OpenRead();
+				int dataLength = chunkReader.ReadInt32();
+				using (System.IO.MemoryStream dataStream = new System.IO.MemoryStream(chunkReader.ReadBytes(dataLength)))
+				{
+					return (BaseProperties)Torvolio.PrilaZo.Serialization.Util.DefaultFormatter.Deserialize(dataStream);
+				}
+			}
+			catch (Exception e)
+			{
+				Torvolio.PrilaZo.Logging.Log(typeof(BaseProperties), "ReadBasePropertiesChunk", e.ToString(), Torvolio.PrilaZo.LoggingType.Error);
+				return null;
+			}
+			finally
+			{
+				chunk.Close();
+			}
+		}
+
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			base.GetObjectData(info, context);

@@ -8,7 +8,7 @@ namespace Torvolio.CyCore
 	[Serializable]
 	public class Selection
 	{
-		private readonly BaseObject selectedObject;
+		private BaseObject selectedObject;
 		private readonly double distance;
 
 		public Selection(BaseObject selectedObject)
@@ -22,9 +22,14 @@ namespace Torvolio.CyCore
 			this.distance = distance;
 		}
 
+		/// <summary>
+		/// The object to select; a handler of the selection may hand the selection on to another
+		/// object (e.g. a grid to its picked row).
+		/// </summary>
 		public BaseObject SelectedObject
 		{
 			get { return this.selectedObject; }
+			set { this.selectedObject = value; }
 		}
 
 		public double Distance

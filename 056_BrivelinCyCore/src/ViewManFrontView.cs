@@ -1,9 +1,6 @@
 using System;
-using System.Drawing;
 using System.Runtime.Serialization;
-using Torvolio.CyCore.Measurement;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 
@@ -19,16 +16,6 @@ namespace Torvolio.CyCore
 	[Serializable]
 	public class ViewManFrontView : ViewMan2D
 	{
-		/// <summary>
-		/// The length of the extension lines beyond the measure line (front plane units).
-		/// </summary>
-		private const double MeasureOverhang = 0.05;
-
-		/// <summary>
-		/// The height of the measure texts (front plane units).
-		/// </summary>
-		private const double MeasureTextHeight = 0.1;
-
 		public ViewManFrontView(Document doc)
 			: base(doc, new Matrix4())
 		{
@@ -97,38 +84,8 @@ namespace Torvolio.CyCore
 			}
 			foreach (MeasureDisplayItem measure in frontView.MeasureDisplayList)
 			{
-				this.InsertMeasure(owner, measure);
+				this.InsertV2DObjectList(owner, measure.CreateV2DObjects());
 			}
-		}
-
-		/// <summary>
-		/// The measure line beside the measured way with its extension lines and the length in
-		/// its middle (written as the single measures write it).
-		/// </summary>
-		private void InsertMeasure(BaseObject owner, MeasureDisplayItem measure)
-		{
-			Vector2 way = measure.End - measure.Start;
-			double length = way.Length;
-			if (Util.NearZero(length))
-			{
-				return;
-			}
-			Vector2 left = new Vector2(-way.y / length, way.x / length);
-			Vector2 start = measure.Start + measure.Offset * left;
-			Vector2 end = measure.End + measure.Offset * left;
-			double side = measure.Offset < 0.0 ? -1.0 : 1.0;
-			LineProperties lineProps = new LineProperties();
-			V2DObjectBehaviorFlags flags = V2DObjectBehaviorFlags.Visible;
-
-			this.InsertLineSegment(owner, start, end, lineProps, flags);
-			this.InsertLineSegment(owner, measure.Start, start + side * MeasureOverhang * left, lineProps, flags);
-			this.InsertLineSegment(owner, measure.End, end + side * MeasureOverhang * left, lineProps, flags);
-
-			MeasureProperties props = Application.BaseProps.FindBaseProperties(typeof(BMeasure), (int)MeasureType.Single) as MeasureProperties;
-			string text = props != null ? props.GetFormatedText(length) : Util.Round(length, 3).ToString();
-			Vector2 middle = (start + end) * 0.5;
-			this.InsertText(owner, new Vector3(middle.x, middle.y, 0.0), text, SystemFonts.DefaultFont, MeasureTextHeight, 0.0,
-				Math.Atan2(way.y, way.x), Color.Black, 1, flags);
 		}
 
 		public override object Clone()

@@ -2,16 +2,13 @@ using System.Diagnostics;
 using System.Drawing;
 
 using FenviVan.MelvaTix;
-using FenviVan.MelvaTix.Doc;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.EventArgs;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Undo;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -75,7 +72,7 @@ namespace RoofBarTools
             this.Referenceplane = null;
             this.RefEdge = null;
             // Cancel keeps the tool active, ready for the next bar.
-            return Tool.Result.Cancel;
+            return Tool.Result.GoOn;
         }
 
         public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
@@ -181,12 +178,12 @@ namespace RoofBarTools
                     // reset all
                     return this.Reset();
                 }
-                return Tool.Result.Cancel;
+                return Tool.Result.GoOn;
             }
             catch
             {
                 // Any exception ends the tool with Escape rather than leaving it half set up.
-                return Tool.Result.Escape;
+                return Tool.Result.Abort;
             }
         }
 

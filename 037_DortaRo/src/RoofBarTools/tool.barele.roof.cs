@@ -1,6 +1,7 @@
 namespace RoofBarTools
 {
     using System.Collections.Generic;
+    using ResourceHelper = Torvolio.PlugIns.RoofConsEx.ResourceHelper;
     using System.Windows.Forms;
     using FenviVan.MelvaTix;
     using Torvolio.CaltaRa.Elements;
@@ -15,7 +16,6 @@ namespace RoofBarTools
     using Torvolio.PlugIns.RoofConsEx;
     using DortaRo;
     using DortaRo.Common.Tools;
-    using DortaRo.Common.Tools.Cursor3d;
     using DortaRo.Common.Tools.Roof;
     using DortaRo.Elements.BarElements;
     using DortaRo.Tools.BarElements;
@@ -24,7 +24,7 @@ namespace RoofBarTools
     /// Tool that places one rafter per pick: the first click fixes the roof surface plane, the
     /// second gives a point whose up-slope axis becomes the rafter.
     /// </summary>
-    internal class RoofRafterTool : DortaRo.Tools.BarElements.ToolRoofBarBase
+    internal class RoofRafterTool : global::DortaRo.Tools.BarElements.ToolRoofBarBase
     {
         /// <summary>
         /// Extra property sets handed to InsertRafter and cloned onto each new rafter; nothing is
@@ -42,7 +42,7 @@ namespace RoofBarTools
         /// </summary>
         Torvolio.CyMath.Geo3D.Poly3 localSurfacePoly;
         public RoofRafterTool(Torvolio.CyCore.Document doc,
-           Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Torvolio.CyCore.Tools.Tool.ExclusiveMode exclusiveMode, DortaRo.Elements.BarElements.BarBaseProperties barProps) :
+           Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Torvolio.CyCore.Tools.Tool.ExclusiveMode exclusiveMode, global::DortaRo.Elements.BarElements.BarBaseProperties barProps) :
            base(doc, foil, undoText, cursor, exclusiveMode, barProps)
         {
             // Sets the cursor to surface picking and clears the plane, so the tool always starts
@@ -158,7 +158,7 @@ namespace RoofBarTools
                 this.stepCount = 0;
                 // Flags are set to empty before the new value, as everywhere in these tools, so
                 // the cursor sees a full replace rather than a merge.
-                this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
+                this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
                 this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.barEle | Cursor3dUniversalFlags.crosswire;
 
                 // Copied before transforming so the world polygon currSurfacePoly is left
@@ -211,7 +211,7 @@ namespace RoofBarTools
                 {
                     this.SetReferencePlane(point);
 
-                    this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
+                    this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
                     this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.crosswire;
 
                     // GetPlaneNextStep may change the step count through ref.
@@ -276,7 +276,7 @@ namespace RoofBarTools
 
             this.Poly.Points.Clear();
 
-            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
+            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
             this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.surfaceUnderCursor;
 
             this.Referenceplane = null;

@@ -15,7 +15,7 @@ namespace Torvolio.CyCore.Grids
 	/// openings, its material, its texture cut from the grid's picture and the scene node showing it.
 	/// </summary>
 	[Serializable]
-	public class GridField : BaseGridField
+	public class GridField : BaseGridField, ICloneable
 	{
 		private double[] distanceX;
 		private double[] distanceY;
@@ -233,6 +233,14 @@ namespace Torvolio.CyCore.Grids
 			destination.materialId = this.materialId;
 			destination.ignoreOpenings = this.ignoreOpenings;
 			destination.fieldTexture = this.fieldTexture;
+		}
+
+		/// <summary>
+		/// A copy of the field (its copy constructor); subclasses return their own kind.
+		/// </summary>
+		public virtual object Clone()
+		{
+			return new GridField(this);
 		}
 
 		/// <summary>

@@ -3,8 +3,8 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Resources;
+using CyUtil = Torvolio.PrilaZo;
 
 using Torvolio.CyGUI.Base;
 

@@ -1,10 +1,10 @@
 using System.Collections.Generic;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
+using CyUtil = Torvolio.PrilaZo;
 
 namespace Torvolio.PlugIns.HtmlHelp
 {
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.HtmlHelp
             HtmlHelpSettingsPage page = new HtmlHelpSettingsPage(true);
             page.SetDataReference(this);
             page.ListImage = CyCore.ResourceHelper.LoadBitmap("imgHtmlHelpSettingsPage");
-            page.TreeImage = ResourceHelper.LoadBitmap("btnEditingToolbar");
+            page.TreeImage = CyCore.ResourceHelper.LoadBitmap("btnEditingToolbar");
             if (args.ParentPageNode != null)
             {
                 args.ParentPageNode.PageNodes.Add(page);

@@ -1,12 +1,10 @@
 using System;
-using Brivelin.CyMath;
-using Brivelin.CyVisu.Public;
-using Brivelin.CyCore.Tools;
-using Brivelin.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyVisu.Public;
+using Torvolio.CyCore.Tools;
+using Torvolio.PrilaZo;
 using DortaRo.Common;
 using DortaRo.Common.Tools;
-using DortaRo.Base.Tools;
-using DortaRo.Common.Def;
 
 namespace DortaRo.Elements.SlabElements
 {

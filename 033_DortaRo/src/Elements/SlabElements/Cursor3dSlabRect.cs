@@ -1,7 +1,6 @@
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Constraint;
-using Brivelin.CyMath;
-using Brivelin.CyVisu.Public;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.CyVisu.Public;
 
 namespace DortaRo.Elements.SlabElements
 {

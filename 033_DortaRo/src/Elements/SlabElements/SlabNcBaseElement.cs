@@ -2,37 +2,33 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
 
-using Brivelin.CyAEC.Collections;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyAEC.Materials;
+using Torvolio.CaltaRa.Collections;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Materials;
 
-using Brivelin.CyAEC;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Constraint;
-using Brivelin.CyCore.Dragging;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.V3D;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.BridaRen;
-using Brivelin.BridaRen.Physics;
-using Brivelin.BridaRen.Solids;
-using Brivelin.CySolid;
-using Brivelin.CySolid.Collections;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
-using Brivelin.PrilaZo;
+using Torvolio.CaltaRa;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Dragging;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyNcStruct;
+using Torvolio.CyNcStruct.Solids;
+using Torvolio.CySolid;
+using Torvolio.CySolid.Collections;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using Torvolio.PrilaZo;
 
-using Brivelin.AECPlus;
-using Brivelin.AECPlus.Elements.Common;
+using FenviVan.MelvaTix;
+using FenviVan.MelvaTix.Elements.Common;
 using DortaRo.Common;
 
 using DortaRo.Common.Tools;
-using DortaRo.Base.Tools;
 
 namespace DortaRo.Elements.SlabElements
 {

@@ -1,4 +1,5 @@
 using System;
+using ResourceHelper = Torvolio.PlugIns.RoofConsEx.ResourceHelper;
 using System.Linq;
 using System.Drawing;
 using System.Windows.Forms;
@@ -13,7 +14,6 @@ using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo;
 using DortaRo.Elements;
 using DortaRo.Elements.BarElements;
-using DortaRo.Common.Data;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyNcStruct.Lib3D;
@@ -273,7 +273,7 @@ namespace DortaRo.Common.Tools
        /// Like SnapBarComponents, but an unfiltered 2D search is limited to BarNcBaseElement and
        /// the first hit is used.
        /// </summary>
-       public DortaRo.Elements.INcElement SnapNcEleComponents(Vector3 point)
+       public global::DortaRo.Elements.INcElement SnapNcEleComponents(Vector3 point)
        {
            try
            {
@@ -524,7 +524,7 @@ namespace DortaRo.Common.Tools
 
        public override Result OnMouseLeave(object sender, System.EventArgs e, IViewMapGeo viewMap)
        {
-          return Result.OK;
+          return Result.Done;
        }
 
        public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
@@ -574,9 +574,9 @@ namespace DortaRo.Common.Tools
           else if (Count > 1)
           {
              P2 = new Vector3(targetPoint);
-             return Result.finished;
+             return Result.Done;
           }
-          return Result.OK;
+          return Result.Done;
        }
        public override void SetStatusbarText()
        {
@@ -612,7 +612,7 @@ namespace DortaRo.Common.Tools
                 // Shift enables additive picking only when more than one element may be selected.
                 // Any key release clears it again.
                 this.ShiftSelectionActive = true;
-                return Result.OK;
+                return Result.Done;
              }
           }
           else if (e.KeyCode == Keys.Escape)
@@ -647,7 +647,7 @@ namespace DortaRo.Common.Tools
                 FillMenu();
              }
           }
-          return Result.OK;
+          return Result.Done;
        }
 
 	   public override void Menu_ExitClick(object sender, EventArgs e)
@@ -742,7 +742,7 @@ namespace DortaRo.Common.Tools
                 }
                 this.AddSelectedObject(this.ShiftSelectionActive, iE as BaseObject);
             }
-            return Result.OK;
+            return Result.Done;
          }
 
        public override void SetStatusbarText()

@@ -1229,6 +1229,13 @@ namespace DortaRo.Common.Tools
             get { return this.foil; }
         }
 
+        /// <summary>
+        /// The number of points taken so far (the points of the tool's polygon).
+        /// </summary>
+        public int Count
+        {
+            get { return this.Poly.PointCount; }
+        }
         public Vector3 P1
         {
             get { return point1; }

@@ -1,4 +1,5 @@
 using System;
+using ResourceHelper = Torvolio.PlugIns.RoofConsEx.ResourceHelper;
 using System.Collections.Generic;
 using System.Text;
 using System.Windows.Forms;
@@ -66,11 +67,11 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		if (e.KeyCode == Keys.ShiftKey && !singleSelection)
 		{
 			ShiftSelectionActive = true;
-			return Result.OK;
+			return Result.Done;
 		}
 		if (e.KeyCode == Keys.Escape && CalledTool != null)
 		{
-			CalledTool.OnDeactivate(Result.Cancel);
+			CalledTool.OnDeactivate(Result.GoOn);
 		}
 		return base.OnKeyDown(sender, e, viewMap);
 	}
@@ -88,7 +89,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		{
 			menu = contextMenu;
 		}
-		return Result.OK;
+		return Result.Done;
 	}
 
 	public override void Menu_ExitClick(object sender, EventArgs e)
@@ -132,7 +133,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		}
 		FireOnSelectedObject(this, new ToolEventSenderArgs(pln));
 		UpdateCursorPlanes();
-		return Result.OK;
+		return Result.Done;
 	}
 
 	private void UpdateCursorPlanes()
@@ -168,7 +169,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 			PlanePN planePN = SnapPlanePN(out snapObject);
 			if (planePN == null)
 			{
-				return Result.OK;
+				return Result.Done;
 			}
 			if (snapObject is Line3)
 			{
@@ -190,13 +191,13 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 				Triangle3List triangle3List = Cursor3dUniversal.SurfaceUnderCursor(this, point);
 				if (triangle3List == null)
 				{
-					return Result.OK;
+					return Result.Done;
 				}
 				planePN.Point.Tag = triangle3List;
 			}
 			else
 			{
-				return Result.OK;
+				return Result.Done;
 			}
 			// The snap object must be attached before AddSelectedObject, because
 			// UpdateCursorPlanes copies it onto the triangles.
@@ -206,7 +207,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		catch (Exception ex)
 		{
 			Logging.Log(this, ex.StackTrace, LoggingType.Error);
-			return Result.OK;
+			return Result.Done;
 		}
 	}
 

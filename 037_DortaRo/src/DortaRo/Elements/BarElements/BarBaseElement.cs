@@ -1,4 +1,5 @@
 using System;
+using ResourceHelper = Torvolio.PlugIns.RoofConsEx.ResourceHelper;
 using System.Drawing;
 using System.Runtime.Serialization;
 
@@ -10,11 +11,9 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
-using Torvolio.PrilaZo.ObjMan.RefObjMan;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyNcStruct;
-using Torvolio.CyNcStruct.Boughs.Collections;
 using Torvolio.PrilaZo;
 using FenviVan.MelvaTix.Elements;
 using Torvolio.CySolid;

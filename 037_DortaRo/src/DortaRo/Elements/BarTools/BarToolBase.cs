@@ -9,8 +9,8 @@ namespace DortaRo.Elements.BarTools {
 	using Torvolio.CyNcStruct.Lib3D;
 	using Torvolio.CyRoof;
 	using Torvolio.CyCore.Collections;
-	using DortaRo.Elements.BarElements;
-	using DortaRo.Common.Tools;
+	using global::DortaRo.Elements.BarElements;
+	using global::DortaRo.Common.Tools;
 	using FenviVan.MelvaTix.Elements.Roof;
 	using System.Windows.Forms;
 	using Torvolio.CyMath;

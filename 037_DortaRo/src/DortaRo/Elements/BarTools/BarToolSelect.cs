@@ -12,7 +12,7 @@ namespace DortaRo.Elements.BarTools {
 	using Torvolio.CyMath;
 	using Torvolio.CaltaRa.Elements;
 	using Torvolio.CyCore.Tools;
-	using DortaRo.Common.Tools;
+	using global::DortaRo.Common.Tools;
 
 	/// <summary>
 	/// A tool - A base version for the timber tools.
@@ -65,7 +65,7 @@ namespace DortaRo.Elements.BarTools {
 			else if(e.KeyCode == Keys.ShiftKey && this.MultiSelect == true) {
 					// ShiftTaste(Mehrfachselektion)
 					this.ShiftSelectionActive	= true;
-					return Tool.Result.Success;
+					return Tool.Result.Done;
 				}
 			return base.OnKeyDown(sender,e,viewMap);
 		}
@@ -92,7 +92,7 @@ namespace DortaRo.Elements.BarTools {
 				menu	= contextMenu;
 				FillMenu();
 			}
-			return CyCore.Tools.Tool.Result.Success;
+			return CyCore.Tools.Tool.Result.Done;
 		}
 
 		/// <summary>
@@ -178,7 +178,7 @@ namespace DortaRo.Elements.BarTools {
 
 				}
 			} // if(node != null)
-			return CyCore.Tools.Tool.Result.Success;
+			return CyCore.Tools.Tool.Result.Done;
 		}
 
 		/// <summary>

@@ -7,6 +7,7 @@ using FenviVan.MelvaTix.Elements;
 using FenviVan.MelvaTix.Elements.Common;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyNcStruct;
+using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.CAM;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;

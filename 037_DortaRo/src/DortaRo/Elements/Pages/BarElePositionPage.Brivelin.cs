@@ -10,8 +10,6 @@ using Infragistics.Win.Misc;
 using Infragistics.Win.UltraWinEditors;
 using System.Resources;
 
-using Torvolio.CaltaRa.Base;
-using Torvolio.CyGUI.Proposal;
 
 namespace DortaRo.Elements.Pages
 {

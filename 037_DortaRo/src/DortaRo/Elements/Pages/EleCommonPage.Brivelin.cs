@@ -1,15 +1,14 @@
 using System;
+using ResourceHelper = FenviVan.MelvaTix.ResourceHelper;
 using System.Text;
 using Torvolio.CyMath;
 using Torvolio.CyCore;
-using Torvolio.CyGUI.Proposal;
 using Torvolio.PrilaZo;
 using Torvolio.CyNcStruct;
 
 using Torvolio.CyGUI.Base;
 
 using System.Windows.Forms;
-using Torvolio.CaltaRa.Base;
 using DortaRo.Elements.BarElements;
 using Torvolio.CyCore.Graphics3D;
 using FenviVan.MelvaTix;

@@ -1,10 +1,10 @@
 using System;
+using ResourceHelper = Torvolio.PlugIns.RoofConsEx.ResourceHelper;
 
 using System.Drawing;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.EventArgs;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 
@@ -49,7 +49,7 @@ namespace DortaRo.Tools.BarElements
             // tool are redrawn away.
             UpdateAllViews(ViewUpdateReason.TransientOjectsChanged);
             //cancel tool
-            document.ToolStack.Pop(Tool.Result.Escape);
+            document.ToolStack.Pop(Tool.Result.Abort);
         }
 
         protected override global::DortaRo.Elements.BarElements.BarBaseElement NewBarElement(
@@ -160,12 +160,12 @@ namespace DortaRo.Tools.BarElements
 
                     // Clearing the points lets the next click start a new bar without restarting
                     // the tool.
-                    return Tool.Result.Cancel;
+                    return Tool.Result.GoOn;
                 }
             }
 
             // Cancel is returned on every path, so the tool stays on the stack after each click.
-            return Tool.Result.Cancel;
+            return Tool.Result.GoOn;
         }
 
         public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)

@@ -9,14 +9,12 @@ namespace DortaRo.Tools.BarElements
     using Torvolio.CyCore.Tools;
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo3D;
-    using Torvolio.CyMath.Geo3D.Convex;
     using Torvolio.CyNcStruct;
     using Torvolio.CyNcStruct.Lib3D;
-    using DortaRo.Common.Tools;
-    using DortaRo.Common.Tools.Cursor3d;
-    using DortaRo.Common.Tools.Roof;
-    using DortaRo.Elements.BarElements;
-    using DortaRo.Elements.BarTools;
+    using global::DortaRo.Common.Tools;
+    using global::DortaRo.Common.Tools.Roof;
+    using global::DortaRo.Elements.BarElements;
+    using global::DortaRo.Elements.BarTools;
 
     /// <summary>
     /// Base for tools that place bars on a roof surface; keeps the picked surface, its roof shape
@@ -28,10 +26,10 @@ namespace DortaRo.Tools.BarElements
         protected Poly3 currSurfacePoly;
 
         public ToolRoofBarBase(Document doc,
-           BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, DortaRo.Elements.BarElements.BarBaseProperties barProps) :
+           BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, global::DortaRo.Elements.BarElements.BarBaseProperties barProps) :
            base(doc, foil, undoText, cursor, exclusiveMode, barProps)
         {
-            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
+            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
             this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.crosswire;
         }
 
@@ -65,7 +63,7 @@ namespace DortaRo.Tools.BarElements
                         // gives world heights.
                         this.currSurfacePoly.Translate(0, 0, shape.GetLevelZ());
 
-                        this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
+                        this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
                         this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.crosswire;
 
                         // Surface picked means the plane is known at once, so no point is needed.

@@ -408,7 +408,7 @@ namespace Torvolio.CaltaRa.Elements
         public void UpdateReferences()
         {
             var refGuidCollList =
-                (GuidCollList) ReferencedGuids.Clone();
+                new List<Guid>(ReferencedGuids);
             foreach (Guid guid1 in refGuidCollList)
             {
                 if (Document.FindBaseObjectByGuid(guid1) is BaseObject mewObject)
@@ -510,12 +510,12 @@ namespace Torvolio.CaltaRa.Elements
             switch (eventArgs.Description)
             {
                 case BaseObjectEventDescription.Changed:
-                    // Inside the Changed case the Mask test is always false; only a BaseOpening as
+                    // Inside the Changed case the None test is always false; only a BaseOpening as
                     // data triggers the update.
-                    if (eventArgs.Data is BaseOpening || (eventArgs.Description == BaseObjectEventDescription.Mask && eventArgs.Data == null))
+                    if (eventArgs.Data is BaseOpening || (eventArgs.Description == BaseObjectEventDescription.None && eventArgs.Data == null))
                     {
                         if (Props is BaseGridProperties gridProps) 
-                            gridProps.UpdateValues();
+                            gridProps.UpdateFieldPolys();
                     }
 
                     break;

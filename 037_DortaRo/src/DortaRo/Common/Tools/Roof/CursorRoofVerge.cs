@@ -1,5 +1,4 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.Tools.Profiles;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;

@@ -52,15 +52,15 @@ namespace DortaRo.Common.Tools.Roof
                         if (targetPoint.GetDistanceTo(point1) < 0.0001 || targetPoint.GetDistanceTo(point2) < 0.0001)
                         {
                             CreateAndInsertIntoRoof(currRoofSurfaceEle, holeProperties, Poly);
-                            return Result.ThreeClicksAreClosed;
+                            return Result.Done;
                         }
                     }
                     // The point is cloned because targetPoint is reused for later cursor moves.
                     Poly.Points.Add(targetPoint.Clone() as Vector3);
                 }
-                return Result.None;
+                return Result.GoOn;
             }
-            catch { return Result.Error; }
+            catch { return Result.Abort; }
         }
 
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
@@ -68,7 +68,7 @@ namespace DortaRo.Common.Tools.Roof
             if (e.KeyData == Keys.Return)
             {
                 CreateAndInsertIntoRoof(currRoofSurfaceEle, holeProperties, Poly);
-                return Result.ThreeClicksAreClosed;
+                return Result.Done;
             }
 
             return base.OnKeyDown(sender, e, viewMap);

@@ -1,4 +1,3 @@
-using FenviVan.MelvaTix.Extensions;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
@@ -49,15 +48,15 @@ namespace DortaRo.Common.Tools.Roof
                     this.ClickStep = 0;
                     var theShape = RectToPoly();
                     CreateAndInsertIntoRoof(currRoofSurfaceEle, holeProperties, theShape);
-                    return Result.ThreeClicksAreClosed;
+                    return Result.Done;
                 }
                 else
                 {
                     this.ClickStep = 0;
                 }
-                return Result.None;
+                return Result.GoOn;
             }
-            catch { return Result.Error; }
+            catch { return Result.Abort; }
         }
 
         /// <summary>

@@ -1,4 +1,5 @@
 using Torvolio.CaltaRa.Elements;
+using ResourceHelper = Torvolio.PlugIns.RoofConsEx.ResourceHelper;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
@@ -11,13 +12,10 @@ using Torvolio.CyMath.Util;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
 using Torvolio.PlugIns.RoofConsEx;
-using Torvolio.PlugIns.RoofConsEx.Util;
-using Torvolio.PlugIns.RoofConsEx.utils;
 
 using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.Elements.Roof;
 
-using DortaRo.Common.GUI.Utils;
 
 using System;
 using System.Collections.Generic;
@@ -25,7 +23,6 @@ using System.Drawing;
 
 using Torvolio.CyMath.Collections;
 
-using Torvolio.CyMath.Visualisation.Scene.Render;
 
 namespace DortaRo.Common.Tools.Roof
 {
@@ -257,12 +254,12 @@ namespace DortaRo.Common.Tools.Roof
             if (this.roofList.Count >= this.CntMaxRoofs)
             {
               this.resultingObject = (object) this;
-              return Result.completed;
+              return Result.Done;
             }
           }
         }
       }
-      return Result.ok;
+      return Result.Done;
     }
   }
   #endregion
@@ -316,12 +313,12 @@ namespace DortaRo.Common.Tools.Roof
             if (this.roofList.Count >= this.CntMaxRoofs)
             {
               this.resultingObject = (object) this;
-              return Result.completed;
+              return Result.Done;
             }
           }
         }
       }
-      return Result.ok;
+      return Result.Done;
     }
   }
   #endregion
@@ -383,9 +380,9 @@ namespace DortaRo.Common.Tools.Roof
       if (this.CurrRoofSurface != null)
       {
         this.resultingObject = (object) this;
-        return Result.completed;
+        return Result.Done;
       }
-      return Result.ok;
+      return Result.Done;
     }
   }
   #endregion
@@ -459,7 +456,7 @@ namespace DortaRo.Common.Tools.Roof
     {
       this.UpdateAllViews(ViewUpdateReason.tool);
       // Cancelling pops the tool with an error result, so the caller creates nothing.
-      this.document.ToolStack.Pop(Result.error);
+      this.document.ToolStack.Pop(Result.Abort);
     }
 
     public override bool GetDistance(out double dis)
@@ -593,7 +590,7 @@ namespace DortaRo.Common.Tools.Roof
               // another surface. The reference plane set above stays in place, though, so a later
               // click no longer comes back into this branch.
               this._roofVergeToolMode = 0;
-              return Result.ok;
+              return Result.Done;
             }
           }
           this.Poly.Points.Clear();
@@ -609,7 +606,7 @@ namespace DortaRo.Common.Tools.Roof
         {
           if (!this.SetPlumbPoints())
           {
-            return Result.error;
+            return Result.Abort;
           }
         }
         else if (this._roofVergeToolMode >= 5)
@@ -626,15 +623,15 @@ namespace DortaRo.Common.Tools.Roof
           if (this._surface != null)
           {
             BaseRoofDragg.CreateAndInsert(this.P1, this.P2, this.P3, this.Document, this.Foil, this.UndoTextRef, this._surface, this._roofDraggProperties);
-            return Result.finished;
+            return Result.Done;
           }
         }
-        return Result.ok;
+        return Result.Done;
       }
       catch (Exception ex) 
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Debug);
-        return Result.error;
+        return Result.Abort;
       }
     }
 
@@ -841,6 +838,7 @@ namespace DortaRo.Common.Tools
   [System.Flags]
   public enum Cursor3dUniversalFlags
   {
+    none = 0,
     surfaceUnderCursor = 1,
     barEle = 2,
     crosswire = 4,

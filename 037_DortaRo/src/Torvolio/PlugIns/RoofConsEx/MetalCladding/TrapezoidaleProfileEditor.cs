@@ -1,4 +1,3 @@
-using Torvolio.CyCore.Definitions;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;

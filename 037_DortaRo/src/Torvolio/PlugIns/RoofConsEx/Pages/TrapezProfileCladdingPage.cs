@@ -1,6 +1,7 @@
 using Torvolio.CyGUI.Base;
 using System;
 using Torvolio.CyGUI.Controls;
+using CyAEC = Torvolio.CaltaRa;
 
 namespace Torvolio.PlugIns.RoofConsEx.Pages
 {

@@ -1,6 +1,7 @@
 namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
 {
     using FenviVan.MelvaTix;
+    using ResourceHelper = Torvolio.PlugIns.RoofConsEx.ResourceHelper;
     using FenviVan.MelvaTix.Elements.Roof;
     using System;
     using System.Diagnostics;

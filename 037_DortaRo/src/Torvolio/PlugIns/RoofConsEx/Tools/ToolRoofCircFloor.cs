@@ -6,7 +6,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
 
 using Torvolio.CyMath;
@@ -21,7 +20,6 @@ using Torvolio.CaltaRa.Elements.Layer;
 
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.Checker;
 
 using FenviVan.MelvaTix;
 using FenviVan.MelvaTix.Elements.Roof;
@@ -197,7 +195,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
             prop.Props, objColl,
             undoText);
         }
-        return Result.finished;
+        return Result.Done;
       }
       return Result.continueCall;
     }

@@ -13,7 +13,6 @@ using Torvolio.CyCore.UndoRedo;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa.Elements.Roof;
 using DortaRo.Common.Tools.Roof;
-using DortaRo.Common.Extensions;
 
 namespace Torvolio.PlugIns.RoofConsEx.Tools
 {

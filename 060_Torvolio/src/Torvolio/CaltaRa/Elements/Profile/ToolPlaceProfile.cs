@@ -15,7 +15,7 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 	private BasePoly basePoly;
 
 	public ToolPlaceProfile(Document doc, BFoil foil)
-		: base(doc, foil, Torvolio.CyCore.ResourceHelper.GetString("strPolySingular"))
+		: base(doc, foil, Torvolio.CyCore.ResourceHelper.GetString("strPolySingular"), null, ExclusiveMode.Exclusive)
 	{
 	}
 
@@ -50,7 +50,7 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 		}
 		// The profile's outline is wrapped as a closed polygon using the view's view-specific
 		// preference.
-		basePoly = new BasePoly(document, viewMan2D.PrefersViewSpecific, profile.GetPoly3(true), filled2DProperties, isProfile: false, isClosed: true);
+		basePoly = new BasePoly(document, viewMan2D.PrefersViewSpecific, profile.GetPoly3(true), filled2DProperties);
 		if (basePoly.GetMutationConstraint(this, Modifications.Move) is ToolConstraint item)
 		{
 			ToolConstraintStack.Push(item);
@@ -76,14 +76,14 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 			// zero.
 			if (vector.LengthSquared > 1.0000000000000002E-10)
 			{
-				obj.Move(vector);
+				obj.Move(vector, false);
 			}
 			// The insert is wrapped in one undo entry, so a single undo removes the placed
 			// outline.
 			document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
 			if (currentViewMap.ViewMan.PrefersViewSpecific)
 			{
-				document.InsertExclusively(obj, currentViewMap);
+				document.InsertExclusively(obj, currentViewMap, Document.UndoMode.CreateItem);
 			}
 			else
 			{

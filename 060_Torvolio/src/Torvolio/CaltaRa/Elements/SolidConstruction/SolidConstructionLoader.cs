@@ -67,7 +67,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
         /// </summary>
         public FourCC Signature
         {
-            get { return AECChunkIDs.CYG_CHUNK_ID_SOLIDCONSTRUCTION_FILEHEAD; }
+            get { return SolidConstructionWriter.CYG_CHUNK_ID_SOLIDCONSTRUCTION_FILEHEAD; }
         }
 
         /// <summary>

@@ -3,6 +3,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 	using Torvolio.CyCore;
 	using Torvolio.CyCore.Collections;
 	using Torvolio.CyCore.Cursors;
+	using Torvolio.CyCore.Tools;
 	using Torvolio.CyMath;
 	using Torvolio.CyMath.Collections;
 	using Torvolio.CyMath.Geo3D;
@@ -46,7 +47,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 					{
 						// Only the first snap's plane is compared with the selected plane. With no
 						// selection, any snapped face is drawn.
-						if (planeTool.SelectedPlane == null || planeTool.SelectedPlane == snapInfo[0].SnapPlane)
+						if (planeTool.snapPlane == null || planeTool.snapPlane == snapInfo[0].SnapPlane)
 						{
 							DrawSnapObjectPlane3D();
 						}

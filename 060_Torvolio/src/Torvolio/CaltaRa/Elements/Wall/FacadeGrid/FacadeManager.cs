@@ -644,7 +644,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
         {
             // The cross grid is built before insertion, so the children inserted below exist when
             // InsertChildrenToDocument runs.
-            facadeElem.Props.BuildCrossGrid();
+            ((BaseGridProperties)facadeElem.Props).BuildCrossGrid();
 
             facadeWall.GridGuid = facadeElem.ObjectGuid;
             // View managers are paused during insertion. They are turned back on only if this call

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using FenviVan.MelvaTix.Doc;
 using FenviVan.MelvaTix.Elements.Roof;
 
 using Torvolio.CyGUI.Base;
