@@ -3,7 +3,6 @@ using Torvolio.CaltaRa.Elements.Stair;
 using Torvolio.CaltaRa.Elements.Stair.StairMath;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Input;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
@@ -170,7 +169,7 @@ namespace Torvolio.PlugIns.StairConstruction
       }
     }
 
-    private bool ComputeStairCurves(BaseStairProperties aBaseStairProps, StairMath.StaircaseBase stair)
+    private bool ComputeStairCurves(BaseStairProperties aBaseStairProps, StaircaseBase stair)
     {
       int attempt = 0;
       bool computed = false;

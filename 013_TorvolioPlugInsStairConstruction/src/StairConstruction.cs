@@ -8,57 +8,32 @@ using System.Windows.Forms;
 using System.Windows.Forms.Design;
 using System.Reflection;
 
-using Torvolio.CyForm;
 
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Dialogs;
-using Torvolio.CyGUI.PropertiesExplorer;
-using Torvolio.CyGUI.PropertiesExplorer.Base;
-using Torvolio.CyGUI.PropertiesExplorer.TypeEdit;
-using Torvolio.CyGUI.Editors;
-using Torvolio.CyGUI.PropertiesExplorer.Editors;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.BaseDataTypes;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Geometries;
-using Torvolio.CyCore.FilingDataTypes;
 using Torvolio.CyCore.Settings;
-using Torvolio.CyCore.Settings.Base;
-using Torvolio.CyCore.Settings.CoolSettings;
-using Torvolio.CyCore.Settings.PropertiesEdit;
-using Torvolio.CyCore.Settings.UserInterface;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyPlugIn;
 using Torvolio.CyCore.PlugIn;
 
 using Torvolio.CyMath;
 
-using Torvolio.CyCore.Requests;
 
-using Torvolio.CyVisu.Foundations;
 
 
 
 
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.FilingDataTypes;
-using Torvolio.CaltaRa.Geometries;
-using Torvolio.CaltaRa.BaseRepresentation;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CaltaRa.Foundations;
-using Torvolio.CaltaRa.Shapes;
 
-using Torvolio.CaltaRa.Base.Representation;
-using Torvolio.CaltaRa.Base.Representation.Graphic;
 
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Stair;
 
-using Torvolio.CyCore.Tools.Base;
-using Torvolio.CaltaRa.Elements.Base;
-using Torvolio.CaltaRa.Base;
 
 #endregion
 

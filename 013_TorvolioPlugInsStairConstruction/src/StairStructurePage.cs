@@ -4,7 +4,6 @@ namespace Torvolio.PlugIns.StairConstruction
     using Torvolio.CaltaRa.Elements.Stair;
     using Torvolio.CaltaRa.Materials;
     using Torvolio.CyCore.Graphics3D;
-    using Torvolio.CyCore.Utils;
     using Torvolio.CyGUI.Base;
     using Torvolio.CyGUI.Controls;
     using Torvolio.CyMath;

@@ -10,7 +10,6 @@ namespace Torvolio.PlugIns.StairConstruction
     using Torvolio.CyCore;
     using Torvolio.CyCore.Cursors;
     using Torvolio.CyCore.Collections;
-    using Torvolio.CyCore.IO;
     using Torvolio.CyCore.Text;
     using Torvolio.CyCore.Tools;
     using Torvolio.CaltaRa;
@@ -198,7 +197,7 @@ namespace Torvolio.PlugIns.StairConstruction
             object sender,
             MouseEventArgs e,
             IViewMapGeo viewMap,
-            ContextMenuStrip contextMenu)
+            ContextMenu contextMenu)
         {
             // The right button goes to the base for its context menu; a left release in two-point
             // mode ends the stair once two points exist.

@@ -241,13 +241,14 @@ internal static unsafe class Module1
     }
 
     /// <summary>
-    /// Turns the solid about the x axis, then the y axis, then the z axis (angles in radians).
+    /// Turns the solid about the x axis, then the y axis, then the z axis (angles in radians), in
+    /// the sense of the math library's rotations (Matrix4.RotationX/Y/Z).
     /// </summary>
     internal static void Rotate(int* solid, double rotationX, double rotationY, double rotationZ)
     {
-        double cx = Math.Cos(rotationX), sx = Math.Sin(rotationX);
-        double cy = Math.Cos(rotationY), sy = Math.Sin(rotationY);
-        double cz = Math.Cos(rotationZ), sz = Math.Sin(rotationZ);
+        double cx = Math.Cos(rotationX), sx = -Math.Sin(rotationX);
+        double cy = Math.Cos(rotationY), sy = -Math.Sin(rotationY);
+        double cz = Math.Cos(rotationZ), sz = -Math.Sin(rotationZ);
         double[,] rx = { { 1, 0, 0 }, { 0, cx, -sx }, { 0, sx, cx } };
         double[,] ry = { { cy, 0, sy }, { 0, 1, 0 }, { -sy, 0, cy } };
         double[,] rz = { { cz, -sz, 0 }, { sz, cz, 0 }, { 0, 0, 1 } };

@@ -69,6 +69,26 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// The text of a direction of north (radians) for a selection list: its degrees (0 to 359), with
+		/// <paramref name="withCompassPoint"/> followed by the nearest of the eight compass points.
+		/// </summary>
+		public static string GetFormattedDirection(double direction, bool withCompassPoint)
+		{
+			double degrees = Util.RadiansToDegrees(direction) % 360.0;
+			if (degrees < 0)
+			{
+				degrees += 360.0;
+			}
+			string text = string.Format("{0:0.#}°", degrees);
+			if (withCompassPoint)
+			{
+				string[] points = { "N", "NW", "W", "SW", "S", "SE", "E", "NE" };
+				text += " " + points[(int)Math.Round(degrees / 45.0) % 8];
+			}
+			return text;
+		}
+
+		/// <summary>
 		/// The width and height of the arrow (changed in place).
 		/// </summary>
 		public Vector2 Size

@@ -7,7 +7,7 @@ namespace Torvolio.CyMath
   /// Mesh vertex: a 3D point with a texture coordinate and a normal.
   /// </summary>
   [Serializable]
-  public class Vertex3 : Vector3
+  public class Vertex3 : Vector3, IComparable<Vertex3>
   {
     #region FIELDS
 
@@ -90,6 +90,14 @@ namespace Torvolio.CyMath
     public override object Clone()
     {
       return new Vertex3(this);
+    }
+
+    /// <summary>
+    /// Orders vertices by x, the order in which the terrain's triangulation sweeps its points.
+    /// </summary>
+    public int CompareTo(Vertex3 other)
+    {
+      return x.CompareTo(other.x);
     }
 
     public override void GetObjectData(SerializationInfo info, StreamingContext context)

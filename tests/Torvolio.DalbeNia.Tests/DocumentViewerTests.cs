@@ -45,6 +45,8 @@ namespace Torvolio.DalbeNia.Tests
         public void LoadedDocumentIsListedWithItsModelAndFoils()
         {
             MainWindow.Set();
+            // as Main starts the scene manager: its base material factory gives the model's materials their look
+            Torvolio.CyVisu.Public.SceneManager.StartupInitialize();
             Document doc = new Document();
             Application.DocList.Add(doc);
             doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);

@@ -254,11 +254,9 @@ namespace Torvolio.CyCore.Collections
 		/// </summary>
 		public virtual V2DObjectCollList Copy()
 		{
-			// Shallow copy made here, not through the virtual Clone: V2DObjectList.Clone copies
-			// through this method.
-			V2DObjectCollList copy = (V2DObjectCollList)this.MemberwiseClone();
-			copy.items = (V2DObject[])this.items.Clone();
-			copy.isReadOnly = false;
+			// A plain list, made here and not through the virtual Clone: V2DObjectList copies and
+			// serializes its items through this method.
+			V2DObjectCollList copy = new V2DObjectCollList(this);
 			for (int i = 0; i < copy.count; i++)
 			{
 				ICloneable element = (object)copy.items[i] as ICloneable;

@@ -101,7 +101,7 @@ namespace Torvolio.CyCore.Tools
 
 		/// <summary>
 		/// The angle (radians) from the reference direction to the direction from the centre to
-		/// the point, both seen along the axis; clockwise is positive. 0 before the centre is known.
+		/// the point, both seen along the axis; counter-clockwise is positive. 0 before the centre is known.
 		/// </summary>
 		public double CalculateAngle(Vector3 point)
 		{
@@ -118,7 +118,7 @@ namespace Torvolio.CyCore.Tools
 			direction.Normalize();
 			double cos = reference.DotProduct(direction);
 			double sin = reference.CrossProduct(direction).DotProduct(this.axis);
-			return -Math.Atan2(sin, cos);
+			return Math.Atan2(sin, cos);
 		}
 
 		protected override Result TransferPoint(Vector3 point)
@@ -181,7 +181,7 @@ namespace Torvolio.CyCore.Tools
 			try
 			{
 				Application.StatusbarText = string.Format(ResourceHelper.GetString("ToolRotate.StatusText"),
-					Util.Round(-CalculateAngle(this.currentPoint) * 180.0 / Math.PI, 2));
+					Util.Round(CalculateAngle(this.currentPoint) * 180.0 / Math.PI, 2));
 			}
 			catch { }
 		}

@@ -87,7 +87,7 @@ namespace Torvolio.CyCore.Tools
 
 		/// <summary>
 		/// The angle (radians) in the view plane from <see cref="BaseAxis2D"/> to the direction from
-		/// the centre to the point; clockwise is positive. 0 before the centre is known.
+		/// the centre to the point; counter-clockwise is positive. 0 before the centre is known.
 		/// </summary>
 		public double CalculateAngle(Vector3 point)
 		{
@@ -104,7 +104,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			double cos = this.baseAxis2D.x * dx + this.baseAxis2D.y * dy;
 			double sin = this.baseAxis2D.x * dy - this.baseAxis2D.y * dx;
-			return -Math.Atan2(sin, cos);
+			return Math.Atan2(sin, cos);
 		}
 
 		protected override Result TransferPoint(Vector3 point)
@@ -154,7 +154,7 @@ namespace Torvolio.CyCore.Tools
 			try
 			{
 				Application.StatusbarText = string.Format(ResourceHelper.GetString("ToolRotate.StatusText"),
-					Util.Round(-CalculateAngle(this.currentPoint) * 180.0 / Math.PI, 2));
+					Util.Round(CalculateAngle(this.currentPoint) * 180.0 / Math.PI, 2));
 			}
 			catch { }
 		}

@@ -959,6 +959,29 @@ namespace Torvolio.PlugIns.StartWizard
             isWizardOpen = false;
         }
         
+        /// <summary>
+        /// Creates the roof over the given contour on the story and inserts it: a roof shape with the
+        /// default roof properties, whose sections are those of the wizard (CreateRoofStructure) unless
+        /// <paramref name="createShapeStructure"/> lets the shape build its own.
+        /// </summary>
+        internal static void CreateRoof(BStory story, Poly3 wallContour, NewRoofData newRoofData,
+            SpecialCladdingData specialCladdingData, bool createShapeStructure)
+        {
+            Document doc = story.Document;
+            RoofShapeProperties defaultProps =
+                Application.BaseProps.FindBaseProperties(typeof(BaseRoofShape), 0) as RoofShapeProperties ?? new RoofShapeProperties();
+            BaseRoofShape roofShape = new BaseRoofShape(doc, story, wallContour, defaultProps, createShapeStructure);
+            if (!createShapeStructure)
+            {
+                CreateRoofStructure(roofShape, wallContour, newRoofData, specialCladdingData);
+            }
+            roofShape.UpdateVisuMaterials();
+            roofShape.RebuildSurfaces(true);
+            roofShape.ConstructSolidGeometryEx(true, true);
+            story.AddRoof(roofShape);
+            doc.Insert(roofShape, story.CurrentFoil);
+        }
+
         internal static void CreateRoofStructure(BaseRoofShape roofShape, Poly3 wallContour, NewRoofData newRoofData, SpecialCladdingData specialCladdingData)
         {
             try

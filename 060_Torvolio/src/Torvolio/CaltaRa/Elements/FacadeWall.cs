@@ -189,7 +189,7 @@ namespace Torvolio.CaltaRa.Elements
         public BBox3 DisplaySize {
             get { 
                 if(FassadeElement == null)
-                return DisplaySize;
+                return new BBox3();
                 
                 return FassadeElement.DisplaySize; }
         }

@@ -1,0 +1,120 @@
+using System;
+using System.Linq;
+using System.Reflection;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Layer;
+using Torvolio.CaltaRa.Elements.Openings;
+using Torvolio.CaltaRa.Elements.Roof;
+using Torvolio.CaltaRa.Elements.Stair;
+using Torvolio.CaltaRa.Elements.Stair.StairMath;
+using Torvolio.CaltaRa.Elements.Terrain;
+using Torvolio.CaltaRa.Elements.Wall;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo3D;
+using Xunit;
+
+namespace Torvolio.CaltaRa.Tests
+{
+    public class FamiliesTests
+    {
+        /// <summary>A 5 m outer wall as the wall tool inserts it, then a wall hole as the hole tool inserts it
+        /// at its middle: the hole leaves length and outer face size alone and cuts its own size out of the
+        /// face and its size times the thickness out of the volume.</summary>
+        [Fact]
+        public void WallQuantitiesWithAnOpeningCutOut()
+        {
+            BStory story = Model.NewDocument();
+            Document doc = story.Document;
+            BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
+            if (props.Count == 0)
+            {
+                props.Add(new BaseWallProperties(typeof(BaseWall), (int)WallType.Outer, false));
+                props.Add(new BaseLayoutProperties(typeof(BaseWall), (int)WallType.Outer, false));
+            }
+            if (((BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties))).Materials.Count == 0)
+                ((BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties))).CreateDefaultMaterials();
+            BaseWall wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
+            doc.Insert(wall, story.CurrentFoil, "Wall");
+            double h = wall.Height, t = wall.Thickness;
+            Assert.Equal(5, wall.Length, 6);
+            Assert.Equal(2 * (5 + t) * h, wall.GetArea(WallAreaType.SurfaceArea), 6);
+            Assert.Equal(5 * t * h, wall.GetVolume(), 6);
+
+            BasePropertiesCollList holeProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseHole), 0);
+            if (holeProps.Count == 0)
+                holeProps.Add(new BaseHoleProperties(HoleType.Wall));
+            BaseHole hole = (BaseHole)new BaseHole(doc, null, (BaseOpeningElementContour)null, null, Vector3.zeroVector, holeProps, HoleType.Wall, true).Clone();
+            hole.SetInsertionParent(null);
+            hole.Transformation.Reset();
+            hole.Transformation.RotateZ(hole.RefNormalRotationZ);
+            hole.Transformation.Move(new Vector3(2.5, 0, hole.Level + 0.5 * hole.Height));
+            doc.Insert(hole, story.CurrentFoil, "Hole");
+            wall.AddChildElement(hole, false);
+            double cut = hole.Width * hole.Height;
+            Assert.Equal(5, wall.Length, 6);
+            Assert.Equal(5 * h, wall.GetWallSideArea(0, false), 6);
+            Assert.Equal(5 * h - cut, wall.GetWallSideArea(0, true), 6);
+            Assert.Equal((5 * h - cut) * t, wall.GetVolume(), 6);
+        }
+
+        /// <summary>The stair tool's step rule: a straight 3.5 m flight over 2.8 m takes the step count whose
+        /// 2 * rise + going lies nearest 0.63 (15 steps of 0.1867 on goings of 0.25); a height under
+        /// one 0.1 riser gives no stair.</summary>
+        [Fact]
+        public void StairStepsFollowTheRiseToRunRule()
+        {
+            BaseStairProperties props = new BaseStairProperties(typeof(BaseStair), 0);
+            props.InputPolygon = new Poly3();
+            props.InputPolygon.Points.Add(new Vector3(0, 0, 0));
+            props.InputPolygon.Points.Add(new Vector3(3.5, 0, 0));
+            StaircaseBase flight = new StaircaseBase(props);
+            Assert.True(flight.CreateCurves(true, false));
+            Assert.Equal(3.5, flight.CurveWalkingLine.Lenght, 6);
+
+            Assert.True(StaircaseBase.ComputeOptimumRiseToRunRatio(props.StairHeight, flight.CurveWalkingLine.Lenght,
+                out int steps, out double rise, out double going));
+            Assert.Equal(15, steps);
+            Assert.Equal(2.8 / 15, rise, 6);
+            Assert.Equal(0.25, going, 6);
+            Assert.False(StaircaseBase.ComputeOptimumRiseToRunRatio(0.05, 3.5, out steps, out rise, out going));
+        }
+
+        /// <summary>The terrain's height lookup casts a ray down onto its triangulated grid: inside the mesh
+        /// it gives the surface height, outside it gives 0.</summary>
+        [Theory]
+        [InlineData(1.0, 1.0, 0.5)]
+        [InlineData(2.5, 1.5, 1.05)]
+        [InlineData(9.0, 1.0, 0.0)]
+        public void TerrainHeightAtAPoint(double x, double y, double height)
+        {
+            Vertex3List points = new Vertex3List();
+            for (int i = 0; i <= 4; i++)
+                for (int j = 0; j <= 4; j++)
+                    points.Add(new Vertex3(i, j, 0.3 * i + 0.2 * j, i, j, 0, 0, 1));
+            VertexTriangle3List triangles = TerrainMath.DelauneyTriangulate(points);
+            MethodInfo lookup = typeof(BaseTerrain).GetMethod("GetPlaneIntersection", BindingFlags.NonPublic | BindingFlags.Static);
+            Assert.Equal(height, (double)lookup.Invoke(null, new object[] { triangles, x, y }), 6);
+        }
+
+        /// <summary>A hip roof over a 10 x 8 rectangle (45 degree pitch, 0.5 overhang on each side): four
+        /// surfaces, two trapezoids and two triangles, together as large as the eaves outline over cos 45.</summary>
+        [Fact]
+        public void HipRoofSurfacesOverARectangle()
+        {
+            Poly3 rect = new Poly3();
+            rect.Points.Add(new Vector3(0, 0, 0));
+            rect.Points.Add(new Vector3(10, 0, 0));
+            rect.Points.Add(new Vector3(10, 8, 0));
+            rect.Points.Add(new Vector3(0, 8, 0));
+            BaseRoof roof = new BaseRoof(null, null, rect, new RoofStyleProperties());
+            Assert.True(roof.RebuildSurfaces(false));
+            Poly3List surfaces = roof.GetRoofPolygons(RoofLayerType.RoofConstruction, false);
+            Assert.Equal(new[] { 3, 3, 4, 4 }, surfaces.Cast<Poly3>().Select(s => s.PointCount).OrderBy(n => n));
+            Assert.Equal(11 * 9 / Math.Cos(Math.PI / 4), surfaces.Cast<Poly3>().Sum(s => s.Area), 6);
+        }
+    }
+}
