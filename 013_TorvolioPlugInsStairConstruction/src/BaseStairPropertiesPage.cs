@@ -101,15 +101,15 @@ namespace Torvolio.PlugIns.StairConstruction
         ///  <description>Description</description>
         /// </listheader>
         ///  <item>
-        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.Error"/></term> 
+        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.DataInvalid"/></term> 
         ///   <description>If updating could not be performed.</description>
         /// </item> 
         ///  <item>
-        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.Collected"/></term> 
+        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated"/></term> 
         ///   <description>If control´s elements are updated.</description>
         /// </item>
         ///  <item>
-        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.Disseminated"/></term> 
+        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated"/></term> 
         ///   <description>If the dialogs data has been updated.</description>
         /// </item>
         /// </list>
@@ -119,13 +119,13 @@ namespace Torvolio.PlugIns.StairConstruction
             // Hier das Problem, dass beim Erzeugen der Mainbuilder, das update in die Elementdaten erfolgt ist.
             // und die steht mehrfach im Stack. Hier eine Flag mit der genau das verhindert wird.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NotUpdated;
+                return UpdateDialogDataResult.NoOperation;
 
             // Data is edited only after a cloned model has been checked, so a null or foreign data
             // object ends here before any control or field is touched.
             BaseStairProperties aStair = Data as BaseStairProperties;
             if (aStair == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             InitReplacementViewTypes(aStair);
 
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.StairConstruction
             // data while the page is only being filled.
             StaircaseBase aStaircase = BaseStair.NewStairModel((BaseStairProperties)aStair.Clone());  // Die Treppenunterklasse auf jedem Fall erstellen
             if (aStaircase == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataInvalid;
 
             // Setting control values below raises their ValueChanged handlers; this flag makes
             // those handlers and nested UpdateDialogData calls return early. It is reset in
@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.StairConstruction
                     // Beim setzen der Elementdaten darf der StairBuilder noch nicht berechnet sein, weil sonst beim Treppenhersteller
                     // zuerst der Builder neu erstellt wird und dann nochmal erstellt wird wegen der veraenderten Elementdaten.
                     if (!(aStaircase.Compute()))
-                        return UpdateDialogDataResult.Error;
+                        return UpdateDialogDataResult.DataInvalid;
 
                     chkNiveau.Checked = aStair.LevelChangeable;
                     // The height shown is derived from the levels, not read from StairHeight; for
@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.StairConstruction
                     ReplacementViewType = aStair.ReplacementViewType;
 
                     UpdateGui();
-                    return UpdateDialogDataResult.Collected;
+                    return UpdateDialogDataResult.DialogUpdated;
                 }
                 else
                 {
@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.StairConstruction
                     aStair.LevelStart = numLevelStart.Value;
                     aStair.ReplacementViewType = ReplacementViewType;
                     UpdateGui();
-                    return UpdateDialogDataResult.Disseminated;
+                    return UpdateDialogDataResult.DataValidated;
                 }
             }
             finally
@@ -361,9 +361,9 @@ namespace Torvolio.PlugIns.StairConstruction
                 if (!aStaircase.Compute())
                     return false;
 
-            // Only spindle and quarter stairs ask the user how to place the change; other types
+            // Only the turning (landing) stairs ask the user how to place the change; other types
             // pass -1 as the mode.
-            if (aData.StairType == eStairType.Spindle || aData.StairType == eStairType.Quarter)
+            if (aData.StairType == eStairType.WoodenLanding || aData.StairType == eStairType.SolidLanding)
             {
 
                 StairLenChangeDlg optDialog = new StairLenChangeDlg();

@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.StairConstruction
         baseProperty.InputPolygon.Points.Add(lastPoint + new Vector3(0.0, 1.0, 0.0));
       }
       baseProperty.InputMode = tool.Mode;
-      return this.ComputeStairCurves(baseProperty, (StairMath.StaircaseBase) new StairMath.LandingStaircaseBase(baseProperty, eStairType.STT_Top));
+      return this.ComputeStairCurves(baseProperty, (StaircaseBase) new LandingStaircaseBase(baseProperty, eStairType.SolidStaircase));
     }
 
     public bool UpdateCursor(Vector3 point)
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.StairConstruction
       try
       {
         Vector2 intersection = new Vector2();
-        if (AB.IntersectLine(CD, intersection) == Line2.IntersectLineResult.ILR_PARALELL)
+        if (AB.IntersectLine(CD, intersection) == Line2.IntersectLineResult.eLinesParallel)
         {
           if (CursorStair.PointOnLine2(CD.p1, AB, tol))
             return 2;

@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.StairConstruction
     public StairAperturePage(bool preInitialize)
     {
       // A pre-initialized page reads only its size and title from resources and builds no
-      // controls. InitializePage must run before UpdateDialogData touches the controls.
+      // controls. InitializeComponent must run before UpdateDialogData touches the controls.
       if (preInitialize)
       {
         this.preInitialized = true;
@@ -36,7 +36,7 @@ namespace Torvolio.PlugIns.StairConstruction
         this.preInitText = resourceManager.GetString("$this.Text");
       }
       else
-        this.InitializePage();
+        this.InitializeComponent();
     }
 
     protected override void Dispose(bool disposing)
@@ -51,10 +51,10 @@ namespace Torvolio.PlugIns.StairConstruction
       // Setting the controls raises change events that call back in here; this guard stops that
       // recursion.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
       BaseStairProperties data = this.Data as BaseStairProperties;
       if (data == null)
-        return UpdateDialogDataResult.Ok;
+        return UpdateDialogDataResult.NoOperation;
       this.updatingDialogData = true;
       UpdateDialogDataResult updateDialogDataResult;
       // false copies the data into the controls; true writes the control values back into the
@@ -63,13 +63,13 @@ namespace Torvolio.PlugIns.StairConstruction
       {
         this.chkStairAperture.Checked = data.StairAperture;
         this.numHeadway.Value = data.Headway;
-        updateDialogDataResult = UpdateDialogDataResult.RefreshDialog;
+        updateDialogDataResult = UpdateDialogDataResult.DialogUpdated;
       }
       else
       {
         data.StairAperture = this.chkStairAperture.Checked;
         data.Headway = this.numHeadway.Value;
-        updateDialogDataResult = UpdateDialogDataResult.RefreshOthers;
+        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
       }
       this.updatingDialogData = false;
       return updateDialogDataResult;
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.StairConstruction
       this.numHeadway.MinValue = 2.0;
       this.numHeadway.Name = "numHeadway";
       this.numHeadway.Value = 2.0;
-      this.numHeadway.ValueType = NumericValueType.Double;
+      this.numHeadway.ValueType = NumericValueType.Common;
       componentResourceManager.ApplyResources(this.lblHeadway, "lblHeadway");
       this.lblHeadway.Name = "lblHeadway";
       this.Controls.Add((Control) this.gBoxStairAperture);

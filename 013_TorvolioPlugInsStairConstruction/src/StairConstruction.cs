@@ -122,12 +122,12 @@ namespace Torvolio.PlugIns.StairConstruction
 
             var noteToolData = new ToolsData( ResourceHelper.GetGuid( "StairConObject" ) );
             noteToolData.ToolName = ResourceHelper.GetString( "StairConObject" );
-            noteToolData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
+            noteToolData.ToolType = ToolsData.TypeOfTool.Menu;
             noteToolData.ToolImageIndex = StairConstructionImageIndex;
             noteToolData.ToolTipText = noteToolData.ToolName;
             // Ties the tool to the stair type with the same index 0 that the properties object
             // uses.
-            noteToolData.AttachToBaseObjectType( typeof(BaseStair), 0 );
+            noteToolData.AttachToBaseObjectType = typeof(BaseStair);
 
             // The list must be created before the three drawing modes below add themselves to it.
             noteToolData.SubOrHowTools = new ToolsDataList();
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             // First create
             var firstSubOrHowElementData = new ToolsData( ResourceHelper.GetGuid( "StairConObjectHow1" ) );
-            firstSubOrHowElementData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
+            firstSubOrHowElementData.ToolType = ToolsData.TypeOfTool.ButtonWithState;
             firstSubOrHowElementData.ToolName = ResourceHelper.GetString( "StairConObjectHow1" );
             firstSubOrHowElementData.ToolTipText = firstSubOrHowElementData.ToolName;
             firstSubOrHowElementData.ToolImageIndex = StairConstructionIcoImageIndex;
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             // Second create
             var StairConstructionTool2HowElementData = new ToolsData( ResourceHelper.GetGuid( "StairConObjectHow2" ) );
-            StairConstructionTool2HowElementData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
+            StairConstructionTool2HowElementData.ToolType = ToolsData.TypeOfTool.ButtonWithState;
             StairConstructionTool2HowElementData.ToolName = ResourceHelper.GetString( "StairConObjectHow2" );
             StairConstructionTool2HowElementData.ToolTipText = StairConstructionTool2HowElementData.ToolName;
             StairConstructionTool2HowElementData.ToolImageIndex = StairConstructionPolyhoIcoImageIndex;
@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             // Third create
             var StairConstructionTool3HowElementData = new ToolsData( ResourceHelper.GetGuid( "StairConObjectHow3" ) );
-            StairConstructionTool3HowElementData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
+            StairConstructionTool3HowElementData.ToolType = ToolsData.TypeOfTool.ButtonWithState;
             StairConstructionTool3HowElementData.ToolName = ResourceHelper.GetString( "StairConObjectHow3" );
             StairConstructionTool3HowElementData.ToolTipText = StairConstructionTool3HowElementData.ToolName;
             StairConstructionTool3HowElementData.ToolImageIndex = StairConstructionLPodmassIcoImageIndex;
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.StairConstruction
             noteToolData.SubOrHowTools.Add( StairConstructionTool3HowElementData );
 
             // Places the category in the Stairs group of the Build ribbon tab.
-            plugInHost.CategoryAddTools( groupPlugInContainer, ApplicationRibbonTabs.Build,
+            plugInHost.CategoryAddTools( groupPlugInContainer, ApplicationRibbonTabs.Building,
                                          BuildingRibbonGroups.Stairs.ToString() );
 
             // Register AddingDialogPages-Event for AEC-StairProperties
@@ -220,17 +220,17 @@ namespace Torvolio.PlugIns.StairConstruction
             {
                 var properties = sender as BaseStairProperties;
                 bool IsStairTypeLanding = false;
-                // Only Landing and LandingLeft get the landings page. Straight, Lhandr and any
+                // Only SolidLanding and WoodenLanding get the landings page. The staircase types and any
                 // other value leave the flag false, so a new landing variant must be added here to
                 // get that page.
                 switch (properties.StairType)
                 {
-                    case eStairType.Landing:
-                    case eStairType.LandingLeft:
+                    case eStairType.SolidLanding:
+                    case eStairType.WoodenLanding:
                         IsStairTypeLanding = true;
                         break;
-                    case eStairType.Straight:
-                    case eStairType.Lhandr:
+                    case eStairType.SolidStaircase:
+                    case eStairType.WoodenStaircase:
                         IsStairTypeLanding = false;
                         break;
                 }
@@ -240,13 +240,13 @@ namespace Torvolio.PlugIns.StairConstruction
                 // or the two-points title if no tool was clicked yet.
                 switch (_StairMenuType)
                 {
-                    case eStairMenuType.StairMenu2Points:
+                    case eStairMenuType.StraightStairCase:
                         e.PageDialog.Text = ResourceHelper.GetString("StairConObjectHow1");
                         break;
-                    case eStairMenuType.StairMenuPolyward:
+                    case eStairMenuType.AngleStairCase:
                         e.PageDialog.Text = ResourceHelper.GetString("StairConObjectHow2");
                         break;
-                    case eStairMenuType.StairMenuLanding:
+                    case eStairMenuType.LandingStairCase:
                         e.PageDialog.Text = ResourceHelper.GetString("StairConObjectHow3");
                         break;
                 }
@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.StairConstruction
         /// This is shared across all instances and set by the click handlers. It exists only to
         /// carry the chosen drawing mode over to the dialog pages.
         /// </summary>
-        private static eStairMenuType _StairMenuType = eStairMenuType.StairMenu2Points;
+        private static eStairMenuType _StairMenuType = eStairMenuType.StraightStairCase;
         /// <summary>
         /// The image list is static, so constructing the plug-in again clears it and refills it.
         /// The image index fields are static too and are overwritten each time.
@@ -345,12 +345,12 @@ namespace Torvolio.PlugIns.StairConstruction
                 Trace.WriteLine(" > Menuklick: Stair 2 Points");
                 // The mode must be stored before the tool is pushed, because the tool may open the
                 // properties dialog, which reads it.
-                _StairMenuType = eStairMenuType.StairMenu2Points;
+                _StairMenuType = eStairMenuType.StraightStairCase;
                 Tool newTool = new StairTool(view.Document,
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextStair2Points"),
                                                 null,
-                                                Tool.ExclusiveMode.ToolCapsulesAllOtherTools,
+                                                Tool.ExclusiveMode.Exclusive,
                                                 StairTool.CursorType.TwoPoints
                                                 );
                 Trace.WriteLine(" > New Tool : Tool polygonal Stair");
@@ -364,12 +364,12 @@ namespace Torvolio.PlugIns.StairConstruction
             if (view != null && view.IsGraphicView && view.Document != null)
             {
                 Trace.WriteLine(" > Menuklick: polygonal Stair");
-                _StairMenuType = eStairMenuType.StairMenuPolyward;
+                _StairMenuType = eStairMenuType.AngleStairCase;
                 Tool newTool = new StairTool(view.Document,
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextPolygonalStairs"),
                                                 null,
-                                                Tool.ExclusiveMode.ToolCapsulesAllOtherTools,
+                                                Tool.ExclusiveMode.Exclusive,
                                                 StairTool.CursorType.TapeWorm
                                                 );
                 Trace.WriteLine(" > New Tool : Tool polygonal Stair");
@@ -382,14 +382,14 @@ namespace Torvolio.PlugIns.StairConstruction
             if (view != null && view.IsGraphicView && view.Document != null)
             {
                 Trace.WriteLine(" > Menuklick: landing Stair");
-                _StairMenuType = eStairMenuType.StairMenuLanding;
+                _StairMenuType = eStairMenuType.LandingStairCase;
                 // Landing stairs use a separate tool class, but they reuse the cursor type of
                 // StairTool.
                 Tool newTool = new StairLandingTool(view.Document,
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextLandingStairs"),
                                                 null,
-                                                Tool.ExclusiveMode.ToolCapsulesAllOtherTools,
+                                                Tool.ExclusiveMode.Exclusive,
                                                 StairTool.CursorType.TapeWorm
                                                 );
                 Trace.WriteLine(" > New Tool : Tool landing Stair");

@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.StairConstruction
 				//
 				// Required for Windows Form Designer support
 				//
-				this.InitializeControls();
+				this.InitializeComponent();
 			}
 		}
 
@@ -180,14 +180,14 @@ namespace Torvolio.PlugIns.StairConstruction
 			// into this method; while a transfer is running, further calls return None and do
 			// nothing.
 			if ( this.updatingDialogData )
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 
 			// The page only works on BaseStairProperties. Any other Data type, or null, returns
 			// Failed before the guard flag is set, so no control or data is touched.
 			BaseStairProperties railTypes = this.Data as BaseStairProperties;
 			if ( railTypes == null )
 				// No railTypes data available.
-				return UpdateDialogDataResult.Failed;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			// This flag is cleared again only at the end of the method, after EnableControls.
 			this.updatingDialogData = true;
@@ -223,14 +223,14 @@ namespace Torvolio.PlugIns.StairConstruction
                 this.rdoNewelCreate.Checked = this.banister.Newel;
 				// One width box serves both shapes. For a round newel it shows NewelDiameter,
 				// otherwise NewelWidth.
-				if ( this.banister.Newelform == eNewelNStaves.eNsCylinder )
+				if ( this.banister.Newelform == eNewelNStaves.Round )
 					this.numNewelWidth.Value = this.banister.NewelDiameter;
 				else
 					this.numNewelWidth.Value = this.banister.NewelWidth;
 				this.numNewelThickness.Value = this.banister.NewelThickness;
 
 				this.rdoStavesCreate.Checked = this.banister.Staves;
-				if ( this.banister.Stavesform == eNewelNStaves.eNsCylinder )
+				if ( this.banister.Stavesform == eNewelNStaves.Round )
 					this.numStavesWidth.Value = this.banister.StavesDiameter;
 				else
 					this.numStavesWidth.Value = this.banister.StavesWidth;
@@ -243,7 +243,7 @@ namespace Torvolio.PlugIns.StairConstruction
 				this.numFoodrailWidth.Value = this.banister.FoodrailWidth;
 				this.numFoodrailThickness.Value = this.banister.FoodrailThickness;
 
-				result = UpdateDialogDataResult.Control;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -287,7 +287,7 @@ namespace Torvolio.PlugIns.StairConstruction
 				else
 					railTypes.HandrailRight = this.banister;
 
-				result = UpdateDialogDataResult.Data;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			// Runs in both directions, so panel states always follow the current combo selections.
@@ -369,31 +369,31 @@ namespace Torvolio.PlugIns.StairConstruction
 		{
 		    // After Items.Clear the index is -1. If the stored form matches no branch, the combo
 		    // stays unselected.
-		    if ( this.banister.Handrailform == eRailform.eRfType1 )
+		    if ( this.banister.Handrailform == eRailform.Type01 )
 			    this.cboHandrailform.SelectedIndex = 0;
-		    else if ( this.banister.Handrailform == eRailform.eRfType2 )
+		    else if ( this.banister.Handrailform == eRailform.Type02 )
 			    this.cboHandrailform.SelectedIndex = 1;
-		    else if ( this.banister.Handrailform == eRailform.eRfType3 )
+		    else if ( this.banister.Handrailform == eRailform.Type03 )
     			this.cboHandrailform.SelectedIndex = 2;
 
             // Only Type1 and Type2 are mapped for the lower rail, matching its two list entries.
-            if (this.banister.Foodrailform == eRailform.eRfType1)
+            if (this.banister.Foodrailform == eRailform.Type01)
                 this.cboFoodrailform.SelectedIndex = 0;
-            else if (this.banister.Foodrailform == eRailform.eRfType2)
+            else if (this.banister.Foodrailform == eRailform.Type02)
                 this.cboFoodrailform.SelectedIndex = 1;
 
-            if ( this.banister.Newelform == eNewelNStaves.eNsCylinder )
+            if ( this.banister.Newelform == eNewelNStaves.Round )
 			    this.cboNewel.SelectedIndex = 0;
-		    else if ( this.banister.Newelform == eNewelNStaves.eNsSquare )
+		    else if ( this.banister.Newelform == eNewelNStaves.Square )
 			    this.cboNewel.SelectedIndex = 1;
-		    else if ( this.banister.Newelform == eNewelNStaves.eNsFreeForm )
+		    else if ( this.banister.Newelform == eNewelNStaves.Freeform )
 			    this.cboNewel.SelectedIndex = 2;
 
-            if (this.banister.Stavesform == eNewelNStaves.eNsCylinder)
+            if (this.banister.Stavesform == eNewelNStaves.Round)
                 this.cboStaves.SelectedIndex = 0;
-            else if (this.banister.Stavesform == eNewelNStaves.eNsSquare)
+            else if (this.banister.Stavesform == eNewelNStaves.Square)
                 this.cboStaves.SelectedIndex = 1;
-            else if (this.banister.Stavesform == eNewelNStaves.eNsFreeForm)
+            else if (this.banister.Stavesform == eNewelNStaves.Freeform)
                 this.cboStaves.SelectedIndex = 2;
 		}
 
@@ -405,31 +405,31 @@ namespace Torvolio.PlugIns.StairConstruction
             this.banister.Handrail = true;
 		    // An index of -1 matches no branch, so the stored form stays unchanged.
 		    if ( this.cboHandrailform.SelectedIndex == 0 )
-				this.banister.Handrailform = eRailform.eRfType1;
+				this.banister.Handrailform = eRailform.Type01;
 			else if ( this.cboHandrailform.SelectedIndex == 1 )
-				this.banister.Handrailform = eRailform.eRfType2;
+				this.banister.Handrailform = eRailform.Type02;
 			else if ( this.cboHandrailform.SelectedIndex == 2 )
-				this.banister.Handrailform = eRailform.eRfType3;
+				this.banister.Handrailform = eRailform.Type03;
 
             if (this.cboNewel.SelectedIndex == 0)
-			    this.banister.Newelform = eNewelNStaves.eNsCylinder;
+			    this.banister.Newelform = eNewelNStaves.Round;
 		    else if ( this.cboNewel.SelectedIndex == 1 )
-			    this.banister.Newelform = eNewelNStaves.eNsSquare;
+			    this.banister.Newelform = eNewelNStaves.Square;
 		    else if ( this.cboNewel.SelectedIndex == 2 )
-			    this.banister.Newelform = eNewelNStaves.eNsFreeForm;
+			    this.banister.Newelform = eNewelNStaves.Freeform;
 
             if (this.cboStaves.SelectedIndex == 0)
-                this.banister.Stavesform = eNewelNStaves.eNsCylinder;
+                this.banister.Stavesform = eNewelNStaves.Round;
             else if (this.cboStaves.SelectedIndex == 1)
-                this.banister.Stavesform = eNewelNStaves.eNsSquare;
+                this.banister.Stavesform = eNewelNStaves.Square;
             else if (this.cboStaves.SelectedIndex == 2)
-                this.banister.Stavesform = eNewelNStaves.eNsFreeForm;
+                this.banister.Stavesform = eNewelNStaves.Freeform;
 
             this.banister.Foodrail = true;
             if (this.cboFoodrailform.SelectedIndex == 0)
-                this.banister.Foodrailform = eRailform.eRfType1;
+                this.banister.Foodrailform = eRailform.Type01;
             else if (this.cboFoodrailform.SelectedIndex == 1)
-                this.banister.Foodrailform = eRailform.eRfType2;
+                this.banister.Foodrailform = eRailform.Type02;
 		}
 		
 		/// <summary>
@@ -606,7 +606,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numComfortableStepRise.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numComfortableStepRise, "numericEditor2");
 			this.numComfortableStepRise.Name = "numericEditor2";
-			this.numComfortableStepRise.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numComfortableStepRise.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// label3
 			// 
@@ -618,14 +618,14 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numComfortableStepTread.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numComfortableStepTread, "numericEditor3");
 			this.numComfortableStepTread.Name = "numericEditor3";
-			this.numComfortableStepTread.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numComfortableStepTread.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// numStepsMaxHeight
 			// 
 			this.numStepsMaxHeight.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numStepsMaxHeight, "numericEditor1");
 			this.numStepsMaxHeight.Name = "numericEditor1";
-			this.numStepsMaxHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numStepsMaxHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// label1
 			// 
@@ -656,7 +656,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			resources.ApplyResources(this.numDisplacement, "numDisplacement");
 			this.numDisplacement.MaxValue = 99D;
 			this.numDisplacement.Name = "numDisplacement";
-			this.numDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// rdoHandrail
 			// 
@@ -677,7 +677,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numFoodrailHeight.MinValue = 0.05D;
 			this.numFoodrailHeight.Name = "numFoodrailHeight";
 			this.numFoodrailHeight.Value = 0.5D;
-			this.numFoodrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numFoodrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblHandrailHeight
 			// 
@@ -692,7 +692,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numHandrailHeight.MaxValue = 1.5D;
 			this.numHandrailHeight.MinValue = 0.8D;
 			this.numHandrailHeight.Name = "numHandrailHeight";
-			this.numHandrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numHandrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// cboFoodrailform
 			// 
@@ -735,7 +735,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numFoodrailWidth.MinValue = 0.01D;
 			this.numFoodrailWidth.Name = "numFoodrailWidth";
 			this.numFoodrailWidth.Value = 0.25D;
-			this.numFoodrailWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numFoodrailWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblFoodrailThickness
 			// 
@@ -761,7 +761,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numFoodrailThickness.MinValue = 0.01D;
 			this.numFoodrailThickness.Name = "numFoodrailThickness";
 			this.numFoodrailThickness.Value = 0.25D;
-			this.numFoodrailThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numFoodrailThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblFoodRail
 			// 
@@ -818,7 +818,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numHandrailformWidth.MinValue = 0.01D;
 			this.numHandrailformWidth.Name = "numHandrailformWidth";
 			this.numHandrailformWidth.Value = 0.25D;
-			this.numHandrailformWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numHandrailformWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblHandrailWidth
 			// 
@@ -834,7 +834,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numHandrailformThickness.MinValue = 0.01D;
 			this.numHandrailformThickness.Name = "numHandrailformThickness";
 			this.numHandrailformThickness.Value = 0.25D;
-			this.numHandrailformThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numHandrailformThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// cboStaves
 			// 
@@ -885,7 +885,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numStavesThickness.MinValue = 0.01D;
 			this.numStavesThickness.Name = "numStavesThickness";
 			this.numStavesThickness.Value = 0.25D;
-			this.numStavesThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numStavesThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblStaveDisplacement
 			// 
@@ -901,7 +901,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numStavesWidth.MinValue = 0.01D;
 			this.numStavesWidth.Name = "numStavesWidth";
 			this.numStavesWidth.Value = 0.25D;
-			this.numStavesWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numStavesWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// numStavesDisplacement
 			// 
@@ -911,7 +911,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numStavesDisplacement.MaxValue = 99D;
 			this.numStavesDisplacement.MinValue = -99D;
 			this.numStavesDisplacement.Name = "numStavesDisplacement";
-			this.numStavesDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numStavesDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblStavesWidth
 			// 
@@ -930,7 +930,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			resources.ApplyResources(this.numStavesDistance, "numStavesDistance");
 			this.numStavesDistance.MaxValue = 99D;
 			this.numStavesDistance.Name = "numStavesDistance";
-			this.numStavesDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numStavesDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblStavesDistance
 			// 
@@ -982,7 +982,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numNewelThickness.MinValue = 0.01D;
 			this.numNewelThickness.Name = "numNewelThickness";
 			this.numNewelThickness.Value = 0.25D;
-			this.numNewelThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numNewelThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// numNewelWidth
 			// 
@@ -993,7 +993,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numNewelWidth.MinValue = 0.01D;
 			this.numNewelWidth.Name = "numNewelWidth";
 			this.numNewelWidth.Value = 0.25D;
-			this.numNewelWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
+			this.numNewelWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblNewelThickness
 			// 
@@ -1066,7 +1066,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			// The base runs first. The controls are created afterwards, during PostInitialize, not
 			// in the constructor.
 			base.PostInitialize();
-			this.InitializeControls();
+			this.InitializeComponent();
 		}
 		#endregion
 	}

@@ -58,7 +58,7 @@ namespace Torvolio.PlugIns.StairConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
 
-            return UpdateDialogDataResult.None;
+            return UpdateDialogDataResult.NoOperation;
         }
 
         #endregion // Methoden(Protected)

@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			}
 			else
 			{
-				this.InitializeComponent();
+				this.InitializeLayout();
 			}
         }
 
@@ -74,12 +74,12 @@ namespace Torvolio.PlugIns.StairConstruction
         {
             // Guards against re-entry while a value is being written to or read from the editor.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
 
             BaseStairProperties baseStair = this.Data as BaseStairProperties;
             // Only stair properties are supported; any other data reports failure.
             if (baseStair == null)
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             this.updatingDialogData = true;
             UpdateDialogDataResult ret;
@@ -89,12 +89,12 @@ namespace Torvolio.PlugIns.StairConstruction
             if (updateDialogData == false)
             {
                 this.numMinLength.Value = baseStair.MinDistanceToNextLanding;
-                ret = UpdateDialogDataResult.Updated;
+                ret = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
                 baseStair.MinDistanceToNextLanding = this.numMinLength.Value;
-                ret = UpdateDialogDataResult.DataChanged;
+                ret = UpdateDialogDataResult.DataValidated;
             }
 
             this.updatingDialogData = false;
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numMinLength.MaxValue = 99D;
             this.numMinLength.Name = "numMinLength";
             this.numMinLength.Value = 1D;
-            this.numMinLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Meter;
+            this.numMinLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // label1
             // 
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			base.PostInitialize ();
 
 			// Builds the deferred controls for a page created with preInitialize.
-			this.InitializeComponent();
+			this.InitializeLayout();
 		}
 
         #endregion // Methoden (Private)

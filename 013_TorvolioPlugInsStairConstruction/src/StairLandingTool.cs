@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.StairConstruction
 		/// </summary>
 		public StairLandingTool
 			(Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, StairTool.CursorType cursorType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, PolyType.ptPolygon)
+			: base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Polyline)
 		{
 			Application.ShowHtmlHelp("InsertStair", true);
 
@@ -82,11 +82,11 @@ namespace Torvolio.PlugIns.StairConstruction
 			// only after a forced refresh.
 			cursorW.Clear3D(viewMap);
 
-			UpdateAllViews(ViewUpdateReason.Cursor);
+			UpdateAllViews(ViewUpdateReason.ClearCursor);
 
 			cursorW.UpdateLandingCursor(currentPoint);
 
-			UpdateAllViews(ViewUpdateReason.Force);
+			UpdateAllViews(ViewUpdateReason.InvalidateView);
 
 			cursorW.Draw3D(viewMap, Vector3.zeroVector);
 		}
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
                 Poly.Points.Clear();
 
-                return Result.Finished;
+                return Result.Done;
 			}
 
             Poly.Points.Clear();
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.StairConstruction
             Result result = base.OnKeyDown(sender, e, viewMap);
 
             // With fewer than two points this returns Processed, so the tool keeps running.
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
                 // always create element on pressing enter or double-click
                 if (Poly.Points.Count >= 2)
@@ -127,11 +127,11 @@ namespace Torvolio.PlugIns.StairConstruction
 
                     Poly.Points.Clear();
 
-                    return Result.Finished;
+                    return Result.Done;
                 }
-                return Result.Processed;
+                return Result.GoOn;
             }
-            else if (result == Result.DeleteLast)
+            else if (result == Result.Abort)
             {
                 // This discards the whole outline, not only its last point.
                 Poly.Points.Clear();
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
 		public override void ToggleInputMode()
 		{
-			UpdateAllViews(ViewUpdateReason.Cursor);
+			UpdateAllViews(ViewUpdateReason.ClearCursor);
 			
 			// Cycles 0, 1, 2, then back to 0; CreateElement passes this to the stair as its input
 			// mode.
@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.StairConstruction
 		{
 			// Views are re-enabled only if this call disabled them, and this also happens after an
 			// exception.
-			bool	unlock	= document.DisableAllViewMans(ViewManEnableToggleFlags.Top3DOnly);
+			bool	unlock	= document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
             try
             {
@@ -210,10 +210,10 @@ namespace Torvolio.PlugIns.StairConstruction
                 props.InputPolygon = new Poly3(Poly);
                 props.InputMode = this.mode;
 
-                if (p.StairType == eStairType.stSplit || p.StairType == eStairType.stStraight)
-                    props.StairType = eStairType.stStraight;
+                if (p.StairType == eStairType.SolidLanding || p.StairType == eStairType.SolidStaircase)
+                    props.StairType = eStairType.SolidLanding;
                 else
-                    props.StairType = eStairType.stWinder;
+                    props.StairType = eStairType.WoodenLanding;
 
                 BStory story = AECManager.GetStoryFromFoil(document, foil);
 
@@ -224,7 +224,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
                 // The label and opening are added only on OK; on cancel the stair is disposed and
                 // nothing is inserted.
-                if (System.Windows.Forms.DialogResult.OK == lastCreatedElement.ShowDialog(Application.MDIParent))
+                if (System.Windows.Forms.DialogResult.OK == lastCreatedElement.ShowDialog(Application.MDIParent as System.Windows.Forms.IWin32Window))
                 {
                     TextProperties textProps = new TextProperties(typeof(BStairText), 0);
                     textProps.ReadDefaults(new CyDialogDefaultsEventArgs(textProps, false));

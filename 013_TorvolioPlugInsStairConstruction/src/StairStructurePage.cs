@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.StairConstruction
             }
             else
             {
-                InitializeComponent();
+                InitializeControls();
             }
             this.landingStair = landingStair;
         }
@@ -154,13 +154,13 @@ namespace Torvolio.PlugIns.StairConstruction
             // at once without touching the data.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.Ok;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             BaseStairProperties props = (this.Data as BaseStairProperties);
             if (props == null)
             {
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             // Assigning the editor values below can raise their change events, and the flag stops
@@ -180,11 +180,11 @@ namespace Torvolio.PlugIns.StairConstruction
                 // WinderStraight) or the quarter-turning one.
                 if (this.landingStair)
                 {
-                    props.StairType = eStairType.Straight;
+                    props.StairType = eStairType.SolidLanding;
                 }
                 else
                 {
-                    props.StairType = eStairType.StraightQuaterTurning;
+                    props.StairType = eStairType.SolidStaircase;
                 }
             }
             else if (cboStairType.SelectedIndex == 1)
@@ -193,11 +193,11 @@ namespace Torvolio.PlugIns.StairConstruction
                 props.HandrailRight.WoodenHandrail = true;
                 if (this.landingStair)
                 {
-                    props.StairType = eStairType.WinderStraight;
+                    props.StairType = eStairType.WoodenLanding;
                 }
                 else
                 {
-                    props.StairType = eStairType.WinderQuaterTurning;
+                    props.StairType = eStairType.WoodenStaircase;
                 }
             }
 
@@ -209,7 +209,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 numFlightpanelThicknessNStringboardWidth.Value = props.FlightpanelThickness;
                 numStringboardThickness.Value = props.StringboardThickness;
                 numDistanceStepToStringboard.Value = props.DistanceStepToStringboard;
-                result = UpdateDialogDataResult.DisplayToData;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -231,13 +231,13 @@ namespace Torvolio.PlugIns.StairConstruction
                 numStringboardThickness.Value = props.StringboardThickness;
                 numDistanceStepToStringboard.Value = props.DistanceStepToStringboard;
 
-                result = UpdateDialogDataResult.DataToDisplay;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             // Stringboard thickness and step-to-stringboard distance apply only to winder stairs,
             // so they are disabled for the straight types. Their stored values are still checked
             // and written above.
-            if ((props.StairType == eStairType.StraightQuaterTurning) || (props.StairType == eStairType.Straight))
+            if ((props.StairType == eStairType.SolidStaircase) || (props.StairType == eStairType.SolidLanding))
             {
                 lblDistanceStepToStringboard.Enabled = false;
                 lblStringboardThickness.Enabled = false;
@@ -261,7 +261,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 texTfrmStep.Visible = false;
                 texTfrmStringboard.Visible = false;
             }
-            else if ((props.StairType == eStairType.WinderQuaterTurning) || (props.StairType == eStairType.WinderStraight))
+            else if ((props.StairType == eStairType.WoodenStaircase) || (props.StairType == eStairType.WoodenLanding))
             {
                 lblDistanceStepToStringboard.Enabled = true;
                 lblStringboardThickness.Enabled = true;
@@ -439,14 +439,14 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numStringboardThickness.MinValue = 1E-3;
             this.numStringboardThickness.Name = "numStringboardThickness";
             this.numStringboardThickness.Value = 1.0;
-            this.numStringboardThickness.ValueType = NumericValueType.Real;
+            this.numStringboardThickness.ValueType = NumericValueType.Common;
             this.numStepShoulder.BackColor = Color.Transparent;
             this.numStepShoulder.DecimalPlaces = -4;
             resources.ApplyResources(this.numStepShoulder, "numStepShoulder");
             this.numStepShoulder.MaxValue = 0.10;
             this.numStepShoulder.Name = "numStepShoulder";
             this.numStepShoulder.Value = 0.10;
-            this.numStepShoulder.ValueType = NumericValueType.Real;
+            this.numStepShoulder.ValueType = NumericValueType.Common;
             // Only the step shoulder editor is wired to a change handler here.
             this.numStepShoulder.ValueChanged += new EventHandler(this.numStepShoulder_ValueChanged);
             this.numDistanceStepToStringboard.BackColor = Color.Transparent;
@@ -455,7 +455,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numDistanceStepToStringboard.MaxValue = 10.0;
             this.numDistanceStepToStringboard.Name = "numDistanceStepToStringboard";
             this.numDistanceStepToStringboard.Value = 1.0;
-            this.numDistanceStepToStringboard.ValueType = NumericValueType.Real;
+            this.numDistanceStepToStringboard.ValueType = NumericValueType.Common;
             resources.ApplyResources(this.lblDistanceStepToStringboard, "lblDistanceStepToStringboard");
             this.lblDistanceStepToStringboard.Name = "lblDistanceStepToStringboard";
             resources.ApplyResources(this.lblStringboardThickness, "lblStringboardThickness");
@@ -469,7 +469,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numFlightpanelThicknessNStringboardWidth.MinValue = 0.1;
             this.numFlightpanelThicknessNStringboardWidth.Name = "numFlightpanelThicknessNStringboardWidth";
             this.numFlightpanelThicknessNStringboardWidth.Value = 0.5;
-            this.numFlightpanelThicknessNStringboardWidth.ValueType = NumericValueType.Real;
+            this.numFlightpanelThicknessNStringboardWidth.ValueType = NumericValueType.Common;
             this.numThicknessStepNCovering.BackColor = Color.Transparent;
             this.numThicknessStepNCovering.DecimalPlaces = -4;
             resources.ApplyResources(this.numThicknessStepNCovering, "numThicknessStepNCovering");
@@ -477,7 +477,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numThicknessStepNCovering.MinValue = 1E-3;
             this.numThicknessStepNCovering.Name = "numThicknessStepNCovering";
             this.numThicknessStepNCovering.Value = 0.25;
-            this.numThicknessStepNCovering.ValueType = NumericValueType.Real;
+            this.numThicknessStepNCovering.ValueType = NumericValueType.Common;
             resources.ApplyResources(this.lblFlightpanelThicknessNStringboardWidth, "lblFlightpanelThicknessNStringboardWidth");
             this.lblFlightpanelThicknessNStringboardWidth.Name = "lblFlightpanelThicknessNStringboardWidth";
             resources.ApplyResources(this.lblThicknessStepNCovering, "lblThicknessStepNCovering");
@@ -597,13 +597,13 @@ namespace Torvolio.PlugIns.StairConstruction
             this.cboStairType.Items.Add(tagCStraightStair);
             this.cboStairType.Items.Add(tagCWinderStair);
             // A stair type outside these four leaves the combo without a selection.
-            if ((props.StairType == eStairType.StraightQuaterTurning) ||
-                (props.StairType == eStairType.Straight))
+            if ((props.StairType == eStairType.SolidStaircase) ||
+                (props.StairType == eStairType.SolidLanding))
             {
                 this.cboStairType.SelectedIndex = 0;
             }
-            else if ((props.StairType == eStairType.WinderQuaterTurning) ||
-            (props.StairType == eStairType.WinderStraight))
+            else if ((props.StairType == eStairType.WoodenStaircase) ||
+            (props.StairType == eStairType.WoodenLanding))
             {
                 this.cboStairType.SelectedIndex = 1;
             }
@@ -639,7 +639,7 @@ namespace Torvolio.PlugIns.StairConstruction
         public override void PostInitialize()
         {
             base.PostInitialize();
-            this.InitializeComponent();
+            this.InitializeControls();
         }
     }
 }

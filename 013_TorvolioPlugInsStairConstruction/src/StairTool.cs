@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.StairConstruction
         /// <param name="exclusiveMode">No changes of mouse or statusbar pane</param>
         /// <param name="cursorType">Input Mode (Two points/tape worm)</param>
         public StairTool(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode, CursorType cursorType) :
-            base(doc, foil, undoText, cursor, exclusiveMode, PolyType.POLY)
+            base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Polyline)
         {
             Application.ShowHtmlHelp("InsertStair", true);
             // Reuses the shared stair defaults so every new stair starts from the last used
@@ -91,10 +91,10 @@ namespace Torvolio.PlugIns.StairConstruction
             // stale stair image is left behind.
             cursorStair.Clear3D(viewMap);
             // Update all views
-            this.UpdateAllViews(ViewUpdateReason.REGULAR);
+            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
             cursorStair.UpdateCursor(this.currentPoint);
             // Update all views
-            this.UpdateAllViews(ViewUpdateReason.ALL);
+            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
             cursorStair.Draw3D(viewMap, Vector3.zeroVector);
         }
 
@@ -127,13 +127,13 @@ namespace Torvolio.PlugIns.StairConstruction
 
         public override void ToggleInputMode()
         {
-            this.UpdateAllViews(ViewUpdateReason.REGULAR);
-            // Cycles the stair side through the enum values from RIGHT up to MIDDLE, then wraps
-            // back to RIGHT.
+            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+            // Cycles the stair side through the enum values from the first up to the last, then
+            // wraps back to the first.
             this.side += 1;
-            if (this.side > eStairSide.MIDDLE)
+            if (this.side > eStairSide.Right)
             {
-                this.side = eStairSide.RIGHT;
+                this.side = eStairSide.Center;
             }
         }
 
@@ -146,7 +146,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 // afterwards so the next stair starts empty.
                 CreateStair();
                 this.Poly.Points.Clear();
-                return Result.FINISH;
+                return Result.Done;
             }
             else
             {
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.StairConstruction
             IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Tool.Result.FINISH)
+            if (result == Tool.Result.Done)
             {
                 // A stair needs at least two points; with fewer the tool stays active instead of
                 // finishing.
@@ -169,11 +169,11 @@ namespace Torvolio.PlugIns.StairConstruction
                 {
                     CreateStair();
                     this.Poly.Points.Clear();
-                    return Result.FINISH;
+                    return Result.Done;
                 }
-                else return Result.OK;
+                else return Result.GoOn;
             }
-            else if (result == Tool.Result.USER_ABORT)
+            else if (result == Tool.Result.Abort)
             {
                 this.Poly.Points.Clear();
             }
@@ -211,7 +211,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 this.Poly.Points.Clear();
             }
 
-            return Result.OK;
+            return Result.GoOn;
         }
 
         #region Private Implementation
@@ -232,7 +232,7 @@ namespace Torvolio.PlugIns.StairConstruction
             // 2D redraws stay off while the stair is built and the dialog is open; they are
             // switched back on in the finally block only when this call turned them off.
             bool w2 = this.document.DisableAllViewMans(
-            ViewManEnableToggleFlags.DRAW2D);
+            ViewManEnableToggleFlags.AccumulateUpdates);
             try
             {
                 BaseStairProperties stairProps =

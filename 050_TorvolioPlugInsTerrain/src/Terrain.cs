@@ -8,7 +8,6 @@ using Torvolio.CaltaRa.Elements.Fence;
 using Torvolio.CaltaRa.Elements.PathConstruction;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Labelling;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;

@@ -10,8 +10,6 @@ namespace Torvolio.Plugins.Terrain
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyGUI.Controls;
 	using Torvolio.CyGUI.Drawing;
-	using Torvolio.CySolid.Shapes;
-	using System;
 	using System.ComponentModel;
 	using System.Drawing;
 	using System.Windows.Forms;

@@ -5,7 +5,6 @@ using System.Text;
 
 using SysForm = System.Windows.Forms;
 
-using Torvolio.Geo.Splines;
 
 using Torvolio.PrilaZo.Windows.Forms;
 
@@ -13,7 +12,6 @@ using Torvolio.CyGUI.Base;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.IO;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 
@@ -24,10 +22,7 @@ using Torvolio.CaltaRa.Model;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyCore.Geometry;
-using Torvolio.CyCore.Geometry.Info;
 
-using Torvolio.CyCore.Display;
 
 
 

@@ -1,8 +1,5 @@
 using System;
-using Torvolio.CaltaRa.Dialogs;
-using Torvolio.CaltaRa.Dialogs.Terrain;
 using Torvolio.CaltaRa.Elements.Terrain;
-using Torvolio.CaltaRa.GUI.Dialogs;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;

@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Forms;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Dialogs.Terrain;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Cursors;

@@ -1,7 +1,6 @@
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Text;
 using Torvolio.CyMath;

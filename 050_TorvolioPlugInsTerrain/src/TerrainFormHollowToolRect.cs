@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Input;
 
 using Torvolio.CyGUI.Base;
 
@@ -14,8 +13,6 @@ using Torvolio.CyMath.Geo2D;
 
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.Base;
-using Torvolio.CaltaRa.GUI;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CyCore.Collections;
 

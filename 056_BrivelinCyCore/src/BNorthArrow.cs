@@ -71,14 +71,15 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// The direction of north in the plan (unit vector).
+		/// The direction of north in the plan (unit vector): y turned clockwise by the rotation, the
+		/// way the transformation's RotateZ turns the arrow.
 		/// </summary>
 		public Vector2 NorthDirection
 		{
 			get
 			{
 				double rotation = this.Props != null ? this.Props.Rotation : 0.0;
-				return new Vector2(-Math.Sin(rotation), Math.Cos(rotation));
+				return new Vector2(Math.Sin(rotation), Math.Cos(rotation));
 			}
 		}
 

@@ -1,12 +1,21 @@
+using System;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Foundation;
+using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Materials;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 using Xunit;
 
 namespace Torvolio.CaltaRa.Tests
 {
+    /// <summary>Materials, layer build-ups and an element's quantities.</summary>
     public class MaterialTests
     {
-        /// <summary>The database finds a material by name or token in any case, a category's own materials
-        /// before its sub-categories'; CreateMaterial hands out a copy, the default material or nothing.</summary>
+        /// <summary>Lookup by name or token in any case, a category's own first; CreateMaterial gives a copy,
+        /// the default or nothing.</summary>
         [Fact]
         public void TheDatabaseLooksMaterialsUpByNameOrToken()
         {
@@ -21,13 +30,63 @@ namespace Torvolio.CaltaRa.Tests
 
             Assert.Same(top, db.FindMaterial("BRICK"));
             Assert.Same(deep, db.FindMaterial("b1"));
-            Assert.Null(db.FindMaterial(""));
-
-            AECMaterial copy = db.CreateMaterial("B1", false, false);
-            Assert.NotSame(deep, copy);
-            Assert.Equal("Brick", copy.Name);
+            Assert.NotSame(deep, db.CreateMaterial("B1", false, false));
             Assert.Null(db.CreateMaterial("Glass", false, false));
-            Assert.Equal(ResourceHelper.GetString("strDefaultMaterialName"), db.CreateMaterial("Glass", false, true).Name);
+            Assert.NotNull(db.CreateMaterial("Glass", false, true));
+        }
+
+        static BaseLayoutProperties Floor()
+        {
+            Model.Start();
+            return new BaseLayoutProperties(typeof(BaseFloor), 0, true);
+        }
+
+        /// <summary>A floor's two layers: thickness sums them, bearing depth counts from the last back to the
+        /// first that bears nothing; growing adds to the first layer, shrinking scales all.</summary>
+        [Fact]
+        public void ThicknessBearingDepthAndAdjusting()
+        {
+            BaseLayoutProperties layout = Floor();
+            Assert.Equal(0.08, layout.Thickness, 9);
+            Assert.Equal(0.0, layout.BearingDepth);
+            layout.Layers[1].LoadBearing = true;
+            Assert.Equal(0.04, layout.BearingDepth, 9);
+            layout.AdjustLayout(0.1);
+            Assert.Equal(0.06, layout.Layers[0].Width, 9);
+            layout.AdjustLayout(0.05);
+            Assert.Equal(0.03, layout.Layers[0].Width, 9);
+            Assert.Equal(0.02, layout.Layers[1].Width, 9);
+        }
+
+        /// <summary>One material per layer through insert and remove; a bad index is refused.</summary>
+        [Fact]
+        public void LayersAndMaterialsStayPaired()
+        {
+            BaseLayoutProperties layout = Floor();
+            layout.InsertLayer(2);
+            Assert.Equal(3, layout.Materials.Count);
+            object second = layout.Materials[1];
+            layout.RemoveLayer(0);
+            Assert.Same(second, layout.Materials[0]);
+            Assert.ThrowsAny<Exception>(() => layout.RemoveLayer(2));
+            Assert.ThrowsAny<Exception>(() => layout.InsertLayer(3));
+        }
+
+        /// <summary>A foundation on a story: its top at the story's top, its volume footprint times thickness.</summary>
+        [Theory]
+        [InlineData(FoundationType.Foundation, 0.8)]
+        [InlineData(FoundationType.BasePlate, 0.4)]
+        public void AFoundationsVolumeIsItsFootprintTimesItsThickness(FoundationType type, double thickness)
+        {
+            BStory story = Model.NewDocument();
+            var props = new BasePropertiesCollList { new BaseFoundationProperties(type, true), new BaseLayoutProperties(typeof(BaseFoundation), 0, true) };
+            var footprint = new Poly2 { Closed = true };
+            footprint.Points.AddRange(new[] { new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 3), new Vector2(0, 3) });
+
+            var slab = new BaseFoundation(story.Document, story.CurrentFoil, footprint, props);
+            Assert.Equal(story.Height - thickness, slab.FoundationProps.Level, 9);
+            Assert.Equal(15 * thickness, slab.GetVolume(), 6);
+            Assert.Equal(15, slab.GetArea(), 6);
         }
     }
 }

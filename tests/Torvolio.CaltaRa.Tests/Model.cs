@@ -8,20 +8,17 @@ using Torvolio.CyCore;
 
 namespace Torvolio.CaltaRa.Tests
 {
-    /// <summary>The start as MDIParent.Main and the window's RegisterFileTypeHandlers run it, and a new
-    /// document as DocumentManager.NewDocument makes it (work and shell foils, then DocumentCreated).</summary>
-    public static class Model
+    /// <summary>The start as Main and the window run it; a new document as NewDocument makes it.
+    /// The window (IMDIParent) takes every call and does nothing.</summary>
+    public class Model : RealProxy
     {
-        class MainWindow : RealProxy
+        Model() : base(typeof(IMDIParent)) { }
+
+        public override IMessage Invoke(IMessage msg)
         {
-            public MainWindow() : base(typeof(IMDIParent)) { }
-            public override IMessage Invoke(IMessage msg)
-            {
-                var call = (IMethodCallMessage)msg;
-                Type type = ((MethodInfo)call.MethodBase).ReturnType;
-                object value = type.IsValueType && type != typeof(void) ? Activator.CreateInstance(type) : null;
-                return new ReturnMessage(value, null, 0, call.LogicalCallContext, call);
-            }
+            var call = (IMethodCallMessage)msg;
+            Type t = ((MethodInfo)call.MethodBase).ReturnType;
+            return new ReturnMessage(t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null, null, 0, null, call);
         }
 
         static bool started;
@@ -38,9 +35,7 @@ namespace Torvolio.CaltaRa.Tests
             Application.RegisterCoreBaseObjectTypes();
             Application.RegisterCoreBaseProperties();
             CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = (IMDIParent)new MainWindow().GetTransparentProxy();
-            // the 2D graphics category, which the DXF import plug-in registers when the plug-ins are collected
-            Application.Categories.FindCategoryByName(CyCore.ResourceHelper.GetString("strCatGraphics2D"), true);
+            Application.MDIParent = (IMDIParent)new Model().GetTransparentProxy();
             AECManager.Initialize();
         }
 

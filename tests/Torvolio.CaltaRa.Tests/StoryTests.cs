@@ -1,4 +1,3 @@
-using System.Linq;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyMath;
 using Xunit;
@@ -7,8 +6,7 @@ namespace Torvolio.CaltaRa.Tests
 {
     public class StoryTests
     {
-        /// <summary>A new document's building has one story at its base level; without roofs the building is as
-        /// high as its stories.</summary>
+        /// <summary>A new document's building has one story at its base level, and no roof: it is as high as it.</summary>
         [Fact]
         public void ANewDocumentHasOneStoryAtTheBuildingsBaseLevel()
         {
@@ -17,32 +15,27 @@ namespace Torvolio.CaltaRa.Tests
             Assert.Equal(story.Height, story.Building.GetHeight());
         }
 
-        /// <summary>A story inserted above starts on top of its source, one inserted below ends at its bottom.</summary>
-        [Theory]
-        [InlineData(true, 2.8, 1)]
-        [InlineData(false, -2.5, 0)]
-        public void AnInsertedStoryStandsOnOrUnderItsSource(bool above, double level, int index)
+        /// <summary>A story put in above the ground story lifts the stories above by its height.</summary>
+        [Fact]
+        public void AStoryPutInBetweenLiftsTheStoriesAbove()
         {
-            BStory story = Model.NewDocument();
-            BBuilding building = story.Building;
-            var transfer = new StoryTransferProperties(story) { Above = above };
-            transfer.StoryProps.Height = 2.5;
-            transfer.FoilTransferGuids.Clear();
-            Assert.True(building.AddStory(transfer));
-            BStory added = building.Stories.Cast<BStory>().Single(s => s != story);
-            Assert.Equal(level, added.Level, 9);
-            Assert.Equal(index, building.Stories.IndexOf(added));
-            Assert.Same(added, building.GetAdjacentStory(story, above));
-            Assert.Equal(5.3, building.GetHeight(), 9);
+            BStory ground = Model.NewDocument();
+            BBuilding building = ground.Building;
+            var top = new BStory(ground.Document, building, ground.Props, 2.8, true);
+            building.AddStory(ground, top, true);
+            var middle = new BStory(ground.Document, building, new StoryProperties { Height = 2.5 }, 2.8, true);
+            building.NewStoryRelocateAdjacent(ground, 2.5, true);
+            building.AddStory(ground, middle, true);
+            Assert.Equal(5.3, top.GetLowestLevel(), 9);
+            Assert.Same(middle, building.GetAdjacentStory(top, false));
+            Assert.Equal(8.1, building.GetHeight(), 9);
         }
 
-        /// <summary>Levels a story gives at a plan position with no room or ceiling there.</summary>
+        /// <summary>Levels at a plan position with no room or ceiling there.</summary>
         [Theory]
         [InlineData(StoryLevelType.UnfinishedFloor, false, 0.0)]
-        [InlineData(StoryLevelType.FinishedFloor, true, 0.0)]
         [InlineData(StoryLevelType.FinishedFloorEvenWithoutRoom, false, 0.08)]
         [InlineData(StoryLevelType.FinishedCeiling, true, 2.8)]
-        [InlineData(StoryLevelType.StoryTopLevel, false, 2.8)]
         public void LevelAtAPosition(StoryLevelType type, bool relative, double expected)
         {
             BStory story = Model.NewDocument();

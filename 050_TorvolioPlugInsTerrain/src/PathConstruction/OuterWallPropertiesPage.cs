@@ -3,13 +3,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     using Torvolio.CaltaRa;
     using Torvolio.CaltaRa.Elements;
     using Torvolio.CaltaRa.Elements.Profile;
-    using Torvolio.CaltaRa.Elements.Structs;
     using Torvolio.CaltaRa.Elements.Terrain;
     using Torvolio.CaltaRa.Materials;
     using Torvolio.CaltaRa.Model;
     using Torvolio.CyCore;
     using Torvolio.CyCore.Graphics3D;
-    using Torvolio.CyCore.Visu.Dialogs;
     using Torvolio.CyGUI.Base;
     using Torvolio.CyGUI.Controls;
     using Torvolio.CyGUI.Sketches;

@@ -7,7 +7,6 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     using Torvolio.CyCore.Collections;
     using Torvolio.CyCore.Cursors;
     using Torvolio.CyCore.Tools;
-    using Torvolio.CyCore.Visu.PlanLayout;
     using Torvolio.CyGUI.Base;
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo2D;

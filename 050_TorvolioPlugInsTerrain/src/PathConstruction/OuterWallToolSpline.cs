@@ -8,26 +8,18 @@ using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.Facets;
 
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Base;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Terrain;
-using Torvolio.CaltaRa.Graphics3D;
 
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Geometry;
-using Torvolio.CyVisu.Geometry.Polybody;
-using Torvolio.CyVisu.Geometry.Polygon;
-using Torvolio.CyVisu.Graphics3D;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Graphics3D;
-using Torvolio.CyCore.ProbabilisticGrid.Probability;
 using Torvolio.CyCore.Tools;
 
 using Torvolio.Plugins.Terrain;

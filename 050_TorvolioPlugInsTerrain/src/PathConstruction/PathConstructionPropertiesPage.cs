@@ -16,11 +16,7 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Graphics3D;
 
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Base;
-using Torvolio.CaltaRa.Graphics3D;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Distribution;
-using Torvolio.CaltaRa.Elements.Layout;
 using Torvolio.CaltaRa.Elements.Profile;
 using Torvolio.CaltaRa.Elements.PathConstruction;
 using Torvolio.CaltaRa.Materials;

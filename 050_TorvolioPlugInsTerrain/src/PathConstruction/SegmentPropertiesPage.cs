@@ -8,7 +8,6 @@ using System.Windows.Forms;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.PathConstruction;
-using Torvolio.CaltaRa.Graphics3D;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyGUI.Controls;

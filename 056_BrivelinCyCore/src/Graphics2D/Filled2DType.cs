@@ -9,6 +9,8 @@ namespace Torvolio.CyCore.Graphics2D
 		Rectangle,
 		Circle,
 		Ellipse,
-		Pie
+		Pie,
+		Triangle,
+		Arrow
 	}
 }

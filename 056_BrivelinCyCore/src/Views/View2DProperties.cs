@@ -77,6 +77,21 @@ namespace Torvolio.CyCore.Views
 		}
 
 		/// <summary>
+		/// Reads the scale stored in the defaults of the 2D view properties (key "Scale"); false when the
+		/// defaults have no category.
+		/// </summary>
+		public bool ReadDefaultScale(CyDialogDefaultsEventArgs eventArgs)
+		{
+			Torvolio.PrilaZo.Configuration.CyConfigCategory category = eventArgs.ConfigCategory;
+			if (category == null)
+			{
+				return false;
+			}
+			this.scale = category.GetValue("Scale", this.scale);
+			return true;
+		}
+
+		/// <summary>
 		/// True for the view of a section.
 		/// </summary>
 		public bool SectionView

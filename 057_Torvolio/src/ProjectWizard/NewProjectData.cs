@@ -21,13 +21,13 @@ namespace ProjectWizard
 		internal NewProjectData()
 		{
 			Flags = Unit.Flags;
-			GridSize = Application.Settings.Grid.GridSize;
+			GridSize = (float)Application.Settings.Grid.GridSize;
             m_saveSettings = true;
 
             AppSettings settings = Application.Settings;
 
             View2DProperties props = new View2DProperties(false);
-            props.ReadDefaultScale(new CyDialogDefaultsEventArgs(props));
+            props.ReadDefaultScale(new CyDialogDefaultsEventArgs(props, false));
 
             // Only scales whose magnitude is greater than 1 replace the default of 50; 1 or 0 keep
             // 50.
@@ -36,7 +36,7 @@ namespace ProjectWizard
                 m_scale = (float)props.Scale;
 			}
 
-			GridSize = settings.Grid.GridSize;
+			GridSize = (float)settings.Grid.GridSize;
 			ShowGrid = settings.Grid.Enabled;
 
             // Bit 0 of the unit flags marks imperial units.

@@ -586,6 +586,9 @@ namespace Torvolio.CyMath.Geo2D
         // Read after n, but it throws before n is used on a polygon with too few points.
         CheckIfValid();
 
+        // Positive and Negative name the sign of the signed area: counter-clockwise and clockwise.
+        if (value == Util.WindingRule.Positive) value = Util.WindingRule.CounterClockwise;
+        if (value == Util.WindingRule.Negative) value = Util.WindingRule.Clockwise;
         // Nothing changes when the current winding already matches. A zero-area outline reports
         // None, so it is reversed for any other requested value.
         if (Winding == value)

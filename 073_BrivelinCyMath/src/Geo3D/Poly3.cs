@@ -360,6 +360,9 @@ namespace Torvolio.CyMath.Geo3D
 				// The count is read before validation, but validation does not change it.
 				int nPoints = this.PointCount;
 				this.ValidateControlPoints();
+				// Positive and Negative name the sign of the signed area: counter-clockwise and clockwise.
+				if (value == Util.WindingRule.Positive) value = Util.WindingRule.CounterClockwise;
+				if (value == Util.WindingRule.Negative) value = Util.WindingRule.Clockwise;
 				// Reversing flips the sign of SignedArea. When the current winding already equals
 				// the requested one nothing changes, and so does a None area.
 				if (this.Winding == value)

@@ -8,7 +8,6 @@ using Torvolio.CyCore.Views;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Collections;
-using Torvolio.CaltaRa.Site;
 using Torvolio.CyMath.Geo2D;
 
 namespace Torvolio.PlugIns.StartWizard
@@ -314,7 +313,7 @@ namespace Torvolio.PlugIns.StartWizard
 					}
 				}
 				StoryProperties storyProperties = new StoryProperties();
-				storyProperties.ReadDefaults(new CyDialogDefaultsEventArgs(storyProperties));
+				storyProperties.ReadDefaults(new CyDialogDefaultsEventArgs(storyProperties, false));
 				// The fallback uses the stored story defaults rather than the registered
 				// properties the constructor uses.
 				m_height = configCategory.GetValue<double>("Height", storyProperties?.Height ?? 2.8);

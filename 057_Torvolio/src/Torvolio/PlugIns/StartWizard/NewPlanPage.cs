@@ -86,11 +86,11 @@ namespace Torvolio.PlugIns.StartWizard
             // back into this method through OnWizardPageChanged; without the flag the write-back
             // would overwrite the data being loaded.
             if (updatingDialogData)
-                return UpdateDialogDataResult.Nothing;
+                return UpdateDialogDataResult.NoOperation;
 
             NewPlanData npd = Data as NewPlanData;
             if (npd == null)
-                return UpdateDialogDataResult.InternalError;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.StartWizard
                 // Effect of change of dialog data - Verify inputs
                 VerifyInput();
 
-                result = UpdateDialogDataResult.DataOk;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -136,7 +136,7 @@ namespace Torvolio.PlugIns.StartWizard
                 optOuterDimensions.Checked = !npd.InnerDimensions;
                 chkSaveSettings.Checked = npd.SaveSettings;
 
-                result = UpdateDialogDataResult.DataChanged;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             updatingDialogData = false;
 
@@ -144,9 +144,9 @@ namespace Torvolio.PlugIns.StartWizard
             pagePlanInner = ResourceHelper.LoadBitmap("img" + Enum.GetName(typeof(RoomType), npd.RoomType) + "Inner");
             pagePlanOuter = ResourceHelper.LoadBitmap("img" + Enum.GetName(typeof(RoomType), npd.RoomType) + "Outer");
             // depending on roomtype show inputs or not
-            numL3.Visible = npd.RoomType != RoomType.Rectangular;
+            numL3.Visible = npd.RoomType != RoomType.Rectangle;
             lbl3.Visible = numL3.Visible;
-            numL4.Visible = npd.RoomType != RoomType.Rectangular;
+            numL4.Visible = npd.RoomType != RoomType.Rectangle;
             lbl4.Visible = numL4.Visible;
             // Only U-shaped and porched rooms use a fifth wall length; rectangular rooms use just
             // the first two.
@@ -233,7 +233,7 @@ namespace Torvolio.PlugIns.StartWizard
             NewPlanData npd = Data as NewPlanData;
             // Rectangular rooms skip validation and leave the labels untouched, so text from a
             // previous shape could remain and still block finishing.
-            if (npd == null || npd.RoomType == RoomType.Rectangular)
+            if (npd == null || npd.RoomType == RoomType.Rectangle)
                 return;
 
             List<int> wrongWalls = npd.GetInvalidDimensionIndexes();
@@ -301,7 +301,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL5.MinValue = 0.01D;
             this.numL5.Name = "numL5";
             this.numL5.Tag = "4";
-            this.numL5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL5.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL4
             // 
@@ -311,7 +311,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL4.MinValue = 0.01D;
             this.numL4.Name = "numL4";
             this.numL4.Tag = "3";
-            this.numL4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL3
             // 
@@ -321,7 +321,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL3.MinValue = 0.01D;
             this.numL3.Name = "numL3";
             this.numL3.Tag = "2";
-            this.numL3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL2
             // 
@@ -331,7 +331,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL2.MinValue = 0.01D;
             this.numL2.Name = "numL2";
             this.numL2.Tag = "1";
-            this.numL2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numL1
             // 
@@ -341,7 +341,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numL1.MinValue = 0.01D;
             this.numL1.Name = "numL1";
             this.numL1.Tag = "0";
-            this.numL1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numL1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbl1
             // 
@@ -385,7 +385,7 @@ namespace Torvolio.PlugIns.StartWizard
             resources.ApplyResources(this.numWallDepth, "numWallDepth");
             this.numWallDepth.MinValue = 0.001D;
             this.numWallDepth.Name = "numWallDepth";
-            this.numWallDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numWallDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblWallHeight
             // 
@@ -453,7 +453,7 @@ namespace Torvolio.PlugIns.StartWizard
             this.numWallHeight.MaxValue = 1000D;
             this.numWallHeight.MinValue = 0.001D;
             this.numWallHeight.Name = "numWallHeight";
-            this.numWallHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
+            this.numWallHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblErrorInput2
             // 

@@ -269,13 +269,13 @@ namespace Torvolio.PlugIns.StartWizard
             // not start a nested update.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.Unrecognized;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             var setupData = base.Data as NewProjectData;
             if (setupData == null)
             {
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             this.updatingDialogData = true;
@@ -356,7 +356,7 @@ namespace Torvolio.PlugIns.StartWizard
                 // first item.
                 this.ParentWizard.CurrentPageIsLastPage =
                     this.optsetRoomType.CheckedIndex == this.optsetRoomType.Items.Count - 1;
-                retVal = UpdateDialogDataResult.Successful;
+                retVal = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -390,7 +390,7 @@ namespace Torvolio.PlugIns.StartWizard
                     this.chkHallConstruction.Checked = this.firstRoofData.IsHallConstruction;
                 }
 
-                retVal = UpdateDialogDataResult.SuccessfulNotParent;
+                retVal = UpdateDialogDataResult.DialogUpdated;
             }
 
             // Set in both directions so the custom editor always shows the stored scale.
@@ -651,7 +651,7 @@ namespace Torvolio.PlugIns.StartWizard
             // 
             this.numUserScale.BackColor = Color.Transparent;
             resources.ApplyResources(this.numUserScale, "numUserScale");
-            this.numUserScale.LabelVisibility = LabelVisibility.Hidden;
+            this.numUserScale.LabelVisibility = LabelVisibility.Never;
             this.numUserScale.MaxValue = 200d;
             this.numUserScale.Name = "numUserScale";
             this.numUserScale.Value = 20d;

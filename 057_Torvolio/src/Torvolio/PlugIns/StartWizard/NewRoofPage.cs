@@ -16,11 +16,9 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Controls;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyNcStruct.Solids;
-using Torvolio.CyVisu.Tools;
 using Torvolio.Preview;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.PlugIns.RoofConstruction;
@@ -211,11 +209,11 @@ namespace Torvolio.PlugIns.StartWizard
             // Setting control values below raises ValueChanged and CheckedChanged, which route
             // back here through OnWizardPageChanged. This flag stops that recursion.
             if (updatingDialogData)
-                return UpdateDialogDataResult.UpdateOk;
+                return UpdateDialogDataResult.NoOperation;
 
             loNewRoofData = Data as NewRoofData;
             if (loNewRoofData == null)
-                return UpdateDialogDataResult.UpdateError;
+                return UpdateDialogDataResult.DataTypeInvalid;
             
             // The flag is cleared again inside ChangeControlEnableState, which always runs before
             // returning. Every exit after this point must pass through it, or the page stays
@@ -422,7 +420,7 @@ namespace Torvolio.PlugIns.StartWizard
                     }
                 }
 
-                lnResult = UpdateDialogDataResult.UpdateDataChanged;
+                lnResult = UpdateDialogDataResult.DataValidated;
 
 		#endregion update
             }
@@ -464,7 +462,7 @@ namespace Torvolio.PlugIns.StartWizard
                 chkHallConstruction.Checked = loNewRoofData.IsHallConstruction;
 
                 // The readback direction returns UpdateRetry rather than UpdateOk.
-                lnResult = UpdateDialogDataResult.UpdateRetry;
+                lnResult = UpdateDialogDataResult.DialogUpdated;
 
                 #endregion readback
             }
@@ -999,7 +997,7 @@ namespace Torvolio.PlugIns.StartWizard
                             loStyleProps = null;
                             loBaseShape.UpdateVisuMaterials();
                             loBaseShape.RebuildSurfaces();
-                            FenviVan.MelvaTix.AECEventArgs loInsert = new FenviVan.MelvaTix.AECEventArgs(null, FenviVan.MelvaTix.eAECEventArgsDescription.ObjectCreated);
+                            FenviVan.MelvaTix.AECEventArgs loInsert = new FenviVan.MelvaTix.AECEventArgs(null, FenviVan.MelvaTix.eAECEventArgsDescription.eBeforeConstructGeometrie);
                             FenviVan.MelvaTix.AECEvents.FireOnInsertBaseObject(loBaseShape, loInsert);
                             loStyleProps = new RoofStyleProperties(((BaseRoofShape) loBaseShape).RoofProps as RoofStyleProperties);
                             // Only the sections actually produced by the built shape are kept, in
@@ -1192,7 +1190,7 @@ namespace Torvolio.PlugIns.StartWizard
                         loNewPoly.Points[loNewPoly.Points.Count - 1].z = lnOffsetZ;
                         // Outer wall faces use positive winding and the inner faces further down
                         // use negative winding, so the two sides face away from each other.
-                        loNewPoly.Winding = Util.WindingRule.GLU_TESS_WINDING_POSITIVE;
+                        loNewPoly.Winding = Util.WindingRule.Positive;
                         AddPolyListToGroup(loGroup, loNewPoly);
                     }
                     // The inner wall face sits one wall depth plus 0.01 inside the outline,
@@ -1210,7 +1208,7 @@ namespace Torvolio.PlugIns.StartWizard
                         loNewPoly.Points[loNewPoly.Points.Count - 1].z = lnOffsetZ;
                         loNewPoly.Points.Add(new Vector3(jDiff));
                         loNewPoly.Points[loNewPoly.Points.Count - 1].z = lnOffsetZ;
-                        loNewPoly.Winding = Util.WindingRule.GLU_TESS_WINDING_NEGATIVE;
+                        loNewPoly.Winding = Util.WindingRule.Negative;
                         AddPolyListToGroup(loGroup, loNewPoly);
                     }
                     if (roofData.RoofType == RoofWizardType.Attic || roofData.AttikaRoof)
@@ -1291,7 +1289,7 @@ namespace Torvolio.PlugIns.StartWizard
                 loFaceList.AddFace();	
                 loFaceList.Parent = group;
                 loFaceList.RecalcNormals();
-                loFaceList.RecalcTexcoords(TextureMode.Asymetric);
+                loFaceList.RecalcTexcoords(TextureMode.PerPlanarFace);
                 Preview.InvalidateCaches();
             }
             catch (Exception e)
@@ -1393,7 +1391,7 @@ namespace Torvolio.PlugIns.StartWizard
                 foreach (RoofSection loPropSection in loStyleProps.RoofSections)
                 {
                     if (typeChanged)
-                        loPropSection.Type = loNewRoofData.RoofType;
+                        loPropSection.Type = (RoofSectionType)loNewRoofData.RoofType;
                     lnCurrentStoryHeight = loStyleProps.RoofSections[0].RoofCreases[0].Height;
                     loPropSection.RoofCreases[0].Pitch = loNewRoofData.Pitch;
                     if (!typeChanged)
@@ -1440,7 +1438,7 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     foreach (RoofSection loPropSection in loStyleProps.RoofSections)
                     {
-                        loPropSection.Type = RoofSectionType.AsymmetricalDoublePitch;
+                        loPropSection.Type = RoofSectionType.Hipped;
                         loPropSection.RoofCreases[0].Height = 0;
                         // A type change resets every section to an asymmetric double pitch at
                         // height 0, with a pitch of pi/4 (45 degrees) and an overhang of 0.5. Hall
@@ -1506,7 +1504,7 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     if (typeChanged)
                     {
-                        loStyleProps.RoofSections[loFaces[i]].Type = loNewRoofData.RoofType;
+                        loStyleProps.RoofSections[loFaces[i]].Type = (RoofSectionType)loNewRoofData.RoofType;
                         if (i == 0)
                             lnCurrentStoryHeight = loStyleProps.RoofSections[loFaces[i]].RoofCreases[0].Height;
                     }
@@ -1612,13 +1610,13 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     foreach (RoofSection loPropSection in loStyleProps.RoofSections)
                     {
-                        loPropSection.Type = RoofSectionType.Symmetrical;
+                        loPropSection.Type = RoofSectionType.GableEnd;
                     }
                     if (typeChanged)
                         numPitch.Value = loNewRoofData.AttikaRoof ? loNewRoofData.AttikaRoofPitch : loNewRoofData.HallPitch;
                 }
                 loStyleProps.RoofSections[lnMainSectionIndex].Type =
-                    RoofSectionType.AsymmetricalDoublePitch;
+                    RoofSectionType.Hipped;
                 
                 if (typeChanged)
                     numOverhang.Value = loStyleProps.RoofSections[lnMainSectionIndex].RoofCreases[0].Overhang;
@@ -2112,7 +2110,7 @@ namespace Torvolio.PlugIns.StartWizard
             Preview.BackgroundTopColor = Color.FromArgb(0, 0, 0, 102);
             Preview.BackpicURL = "";
             Preview.CurrentObject = null;
-            Preview.DisplayMode = DisplayMode.Textured;
+            Preview.DisplayMode = DisplayMode.GouraudTextured;
             resources.ApplyResources(Preview, "TorvolioPreview");
             Preview.DrawSnapGhost = true;
             Preview.FixedLineColor = Color.Black;
@@ -2130,7 +2128,7 @@ namespace Torvolio.PlugIns.StartWizard
             Preview.Ortho = false;
             Preview.PhiPsiLocked = false;
             Preview.PickRadius = 7.5;
-            Preview.RayAntialias = AntialiasMode.Low;
+            Preview.RayAntialias = AntialiasMode.Light;
             Preview.ShowFaceNormals = false;
             Preview.ShowVertexNormals = false;
             Preview.SnapEditing = false;
@@ -2141,7 +2139,7 @@ namespace Torvolio.PlugIns.StartWizard
             Preview.SnapPointsVisible = false;
             Preview.SnapPointTransparency = 0.25;
             Preview.SnapRadius = 0.3;
-            Preview.SnapsOn = SnapFlags.All;
+            Preview.SnapsOn = SnapFlags.SnapOnAll;
             Preview.TextureBasePath = "";
             Preview.UIEnabled = true;
             Preview.ViewLocked = false;
@@ -2158,7 +2156,7 @@ namespace Torvolio.PlugIns.StartWizard
             Controls.Add(panelRoof);
             Controls.Add(cboCurrentCrease);
             Name = "NewRoofPage";
-            FinishingWizardPage += new CyFinishDialogEventHandler(OnFinishNCP);
+            PageFinishing += new CyFinishDialogEventHandler(OnFinishNCP);
             panelRoof.ResumeLayout(false);
             grpUserDefindef.ResumeLayout(false);
             grpRoofSettings.ResumeLayout(false);

@@ -13,9 +13,7 @@ using Torvolio.CyMath.Geo2D;
 
 using Torvolio.CyPlugIn;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Modules;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyCore.Tools;
@@ -110,11 +108,11 @@ namespace Torvolio.PlugIns.StartWizard
             // Add the menu.
 
             PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("strProjectWizard"),
-                MenuCategories.Desk3D, SubMenuCategories.Planwork, OnMenuEntryStartWizard, -1, null);
+                MenuCategories.File, SubMenuCategories.FileNew, OnMenuEntryStartWizard, -1, null);
             
             // Index 1 places the entry within the Planwork submenu.
             plugInMenuEntry.EntryIndex = 1;
-            plugInMenuEntry.Activate = MenuEntryActivation.ActiveAndBlocked;
+            plugInMenuEntry.Activate = MenuEntryActivation.Active;
             plugInHost.MenuAddEntry(plugInMenuEntry);
 
             Application.RegisterAppMessage(StartWizard.ShowWizardMessageId, ResourceHelper.GetString("strStartWizard"), true);
@@ -312,7 +310,7 @@ namespace Torvolio.PlugIns.StartWizard
                         RunProjectWizard();
                         break;
 
-                    case StartWizardClosingReason.Training:
+                    case StartWizardClosingReason.RunVideos:
                         OpenTrainingVideos();
                         break;
                 }
@@ -321,7 +319,7 @@ namespace Torvolio.PlugIns.StartWizard
                 Application.Settings.Message.MessageStates[StartWizard.ShowWizardMessageId] = startWizardDialog.ShowAgain;
 
                 // store new dialog settings
-                CyDialogData messageSettings = Application.Settings.Message;
+                MessageSettings messageSettings = Application.Settings.Message;
 
                 string categoryName = messageSettings.GetCategoryName(CyConfigCategoryType.General);
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
@@ -352,7 +350,7 @@ namespace Torvolio.PlugIns.StartWizard
         private static void LoadPreviewImages()
         {
             StartWizard.previewImages = new Dictionary<Image, string>();
-            string pathImage = IOManager.IORegistry[CyFileType.Project].DefaultPaths.GetDefaultPath();
+            string pathImage = IOManager.IORegistry[CyFileType.Document].DefaultPaths.GetDefaultPath();
 
             string[] files = Directory.GetFiles(pathImage, "*.jpg", SearchOption.AllDirectories);
             // get list of JPG files which have a CYP file twin
@@ -380,7 +378,7 @@ namespace Torvolio.PlugIns.StartWizard
                 string projectFile = string.Empty;
                 bool fileFound = false;
 
-                foreach (IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.Project].LoadableFileTypes)
+                foreach (IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.Document].LoadableFileTypes)
                 {
                     foreach (string extension in fileTypeDescription.Extensions)
                     {
@@ -526,11 +524,11 @@ namespace Torvolio.PlugIns.StartWizard
                 // Apply new unit settings
                 if (!gridDialogData.UseImperial)
                 {
-                    settings.Unit.Flags &= ~(UnitFlags.UseImperial);
+                    settings.Unit.Flags &= ~(UnitFlags.UseImperialFormat);
                 }
                 else
                 {
-                    settings.Unit.Flags |= UnitFlags.UseImperial;
+                    settings.Unit.Flags |= UnitFlags.UseImperialFormat;
                 }
 
 
@@ -631,7 +629,7 @@ namespace Torvolio.PlugIns.StartWizard
                         Application.ActiveFoil,
                         string.Empty,
                         null,
-                        Tool.ExclusiveMode.Normal,
+                        Tool.ExclusiveMode.Nestable,
                         newPlanData,
                         newStoryData,
                         newRoofData,
@@ -689,13 +687,13 @@ namespace Torvolio.PlugIns.StartWizard
             {
                 Document doc = Application.ActiveDocument;
 
-                doc.DocUndoManager.OpenEntry(UndoManager.UndoType.User,
+                doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted,
                     ResourceHelper.GetString("strUndoInsertPlan"));
 
                 // The returned flag records whether view managers were enabled, so they are only
                 // re-enabled below if this call disabled them.
                 bool isViewManDisabled = doc.DisableAllViewMans(
-                   ViewManEnableToggleFlags.CheckIfEnabled);
+                   ViewManEnableToggleFlags.None);
 
                 // first story
 
@@ -709,7 +707,7 @@ namespace Torvolio.PlugIns.StartWizard
                 if (hadActiveDocument)
                 {
                     // create a new Building and story object
-                    BaseObjectCollList buildings = environment.GetObjects(ObjectSearchScope.WholeModel, environment.CurrentBuilding, typeof(BaseWall));
+                    BaseObjectCollList buildings = environment.GetObjects(ObjectSearchScope.GivenObject, environment.CurrentBuilding, typeof(BaseWall));
                     if (buildings.Count > 0)
                     {
                         BBuilding building = new BBuilding(doc, environment);
@@ -789,14 +787,14 @@ namespace Torvolio.PlugIns.StartWizard
                 }
 
                 // After we got the completed floor, we can work on the walls (when inserted).
-                BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.WholeModel, story1, typeof(BaseWall));
+                BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.GivenObject, story1, typeof(BaseWall));
 
                 BaseObjectCollList recentlyUpdatedIntersectionObjects = new BaseObjectCollList();
                 foreach (IBaseObject bo in objects)
                 {
                     BaseWall wall = (BaseWall)bo;
 
-                    WallIntersector.AddOneWall(wall, wall.Foil, IntersectionMode.Normal, false, true, recentlyUpdatedIntersectionObjects);
+                    WallIntersector.AddOneWall(wall, wall.Foil, IntersectionMode.Always, false, true, recentlyUpdatedIntersectionObjects);
                 }
 
                 foreach (IBaseObject bo in objects)
@@ -892,7 +890,7 @@ namespace Torvolio.PlugIns.StartWizard
                 if (newRoofData.RoofType == RoofWizardType.Attic || newRoofData.AttikaRoof)
                 {
                     // Bearing depth 0 is set on walls of the topmost story only.
-                    objects = environment.GetObjects(ObjectSearchScope.WholeModel, environment.CurrentBuilding.Stories[environment.CurrentBuilding.Stories.Count - 1], typeof(BaseWall));
+                    objects = environment.GetObjects(ObjectSearchScope.GivenObject, environment.CurrentBuilding.Stories[environment.CurrentBuilding.Stories.Count - 1], typeof(BaseWall));
 
                     foreach (IBaseObject bo in objects)
                     {
@@ -903,7 +901,7 @@ namespace Torvolio.PlugIns.StartWizard
 
                     if (newRoofData.RoofType == RoofWizardType.Attic)
                     {
-                        BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.WholeModel, 
+                        BaseObjectCollList floors = environment.GetObjects(ObjectSearchScope.GivenObject, 
                             environment.CurrentBuilding.Stories[environment.CurrentBuilding.Stories.Count - 1],
                             typeof(BaseFloor));
                         foreach (IBaseObject bo in floors)
@@ -946,8 +944,8 @@ namespace Torvolio.PlugIns.StartWizard
                 // The rotation is the difference between target and current angle, so the arrow
                 // ends at the wizard's alignment whatever its start.
                 northArrow.Rotate(northArrow.GetVisualizationObject().GetWorldPosition(), 
-                    Vector3.unitZ, Util.DegreesToRadians((double)newRoofData.Alignment) - northArrow.Pu().Rotation);
-                northArrow.Pu().Rotation = Util.DegreesToRadians((double)newRoofData.Alignment);
+                    Vector3.unitZ, Util.DegreesToRadians((double)newRoofData.Alignment) - northArrow.Props.Rotation, false);
+                northArrow.Props.Rotation = Util.DegreesToRadians((double)newRoofData.Alignment);
                 doc.ViewManInsert(northArrow);
             }
             catch (Exception exception)
@@ -1057,9 +1055,9 @@ namespace Torvolio.PlugIns.StartWizard
                     {
                         // At most one cladding kind is switched on, since each flag compares the
                         // same cladding type to a different value.
-                        roofCrease.TrapezCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Trapez;
-                        roofCrease.StandingSeamCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Trapezbinder;
-                        roofCrease.CorrugatedSheetCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Wellblech;
+                        roofCrease.TrapezCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Trapeze;
+                        roofCrease.StandingSeamCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.StandingSeam;
+                        roofCrease.CorrugatedSheetCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.CorrugatedSheet;
 
                         if (roofCrease.TrapezCladding.Create)
                         {
@@ -1122,20 +1120,20 @@ namespace Torvolio.PlugIns.StartWizard
                 crease.Pitch = roofShapeProps.TrussPitchTopEdge;
             }
 
-            crease.SetComponentUsed(RoofComponentType.HallPurlin, false);
-            crease.SetComponentUsed(RoofComponentType.Purlin, true);
+            crease.SetComponentUsed(RoofComponentType.CollarBeam, false);
+            crease.SetComponentUsed(RoofComponentType.Rafter, true);
             crease.ParentSection.InferiorPurlin.ToCreate = true;
 
-            crease.SetComponentUsed(RoofComponentType.MiddlePurlin, false);
-            crease.SetComponentUsed(RoofComponentType.Eaves, false);
+            crease.SetComponentUsed(RoofComponentType.CentrePurlin, false);
+            crease.SetComponentUsed(RoofComponentType.RidgePurlin, false);
 
             roofShapeProps.TrussE = specialCladdingData.TrussE;
             roofShapeProps.TrussE1 = specialCladdingData.TrussE1;
 
-            crease.Rafter.CutType1 = eRafterCutType.ToCenter;
-            crease.Rafter.CutType2 = eRafterCutType.Cutted;
+            crease.Rafter.CutType1 = eRafterCutType.eRightAngled;
+            crease.Rafter.CutType2 = eRafterCutType.eVertical;
 
-            crease.RafterRidgeType = eRafterRidgeType.RafterPlusHeight;
+            crease.RafterRidgeType = eRafterRidgeType.eLapJoint;
             crease.RafterRidgeCutProjection = 0.0;
 
             crease.HallPurlins.CircaPurlinDistance = rafterDistance;
@@ -1181,7 +1179,7 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     // In hall construction, straight sections get height 0 and all other section
                     // types the fixed HallConstructionHeight, ignoring the crease info height.
-                    roofCrease.Height = (roofCrease.ParentSection.Type == RoofSectionType.Straight) ? 0 : HallConstructionHeight;
+                    roofCrease.Height = (roofCrease.ParentSection.Type == RoofSectionType.GableEnd) ? 0 : HallConstructionHeight;
                 }
                 else
                 {

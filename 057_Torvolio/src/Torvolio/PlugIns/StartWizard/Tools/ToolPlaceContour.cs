@@ -64,7 +64,7 @@ namespace Torvolio.PlugIns.StartWizard.Tools
             this.SetCursorContruction(walls);
             // Registers the align and foundation offsets that the user can toggle; the chosen one
             // arrives as ToggleOffset.
-            walls.AddToggleOffsets(this.toggleOffsets, Modifications.AlignWall | Modifications.FoundationWall);
+            walls.AddToggleOffsets(this.toggleOffsets, Modifications.Move);
         }
 
         private void SetCursorContruction(BConstructionalElement construction)
@@ -76,7 +76,7 @@ namespace Torvolio.PlugIns.StartWizard.Tools
             {
                 return;
             }
-            cs.TypeOfCursor = CursorStandard.CursorType.Xyz;
+            cs.TypeOfCursor = CursorStandard.CursorType.CrossWire;
             cs.Lines3DClear();
 
             ISceneNode constructionNode = construction.GetVisualizationObject();
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.StartWizard.Tools
                                    this.roofData, this.specialCladdingData);
 
             // tool finishes
-            return Result.Finish;
+            return Result.Done;
         }
 
         #endregion
