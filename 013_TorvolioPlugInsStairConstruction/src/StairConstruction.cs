@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.StairConstruction
             noteToolData.ToolTipText = noteToolData.ToolName;
             // Ties the tool to the stair type with the same index 0 that the properties object
             // uses.
-            noteToolData.AttachToBaseObjectType = typeof(BaseStair);
+            noteToolData.AttachToBaseObjectType( typeof(BaseStair), 0 );
 
             // The list must be created before the three drawing modes below add themselves to it.
             noteToolData.SubOrHowTools = new ToolsDataList();

@@ -82,7 +82,7 @@ namespace Torvolio.CyCore
 			string text = string.Format("{0:0.#}°", degrees);
 			if (withCompassPoint)
 			{
-				string[] points = { "N", "NW", "W", "SW", "S", "SE", "E", "NE" };
+				string[] points = { "N", "NE", "E", "SE", "S", "SW", "W", "NW" };
 				text += " " + points[(int)Math.Round(degrees / 45.0) % 8];
 			}
 			return text;

@@ -159,7 +159,10 @@ namespace Torvolio.ZenlaFen
                     
                 }
                 
-                Thread.CurrentThread.TrySetApartmentState(ApartmentState.STA);
+                // Main runs as STA already ([STAThread]); Mono throws for any started thread, even when
+                // the state would not change.
+                if (Thread.CurrentThread.GetApartmentState() != ApartmentState.STA)
+                    Thread.CurrentThread.TrySetApartmentState(ApartmentState.STA);
 
                 ErrorHandling.ErrorHandler exceptionHandler = new ErrorHandling.ErrorHandler();
                 // This handler receives exceptions raised on the UI thread while Application.Run

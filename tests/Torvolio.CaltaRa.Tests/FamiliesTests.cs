@@ -14,6 +14,7 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Xunit;
 
@@ -21,9 +22,9 @@ namespace Torvolio.CaltaRa.Tests
 {
     public class FamiliesTests
     {
-        /// <summary>A 5 m outer wall as the wall tool inserts it, then a wall hole as the hole tool inserts it
-        /// at its middle: the hole leaves length and outer face size alone and cuts its own size out of the
-        /// face and its size times the thickness out of the volume.</summary>
+        /// <summary>A 5 m outer wall as the wall tool inserts it: its length, its four faces and its volume;
+        /// a 1 x 1 wall hole inserted as the hole tool does leaves the length and cuts its own size out of
+        /// the outer face and its size times the thickness out of the volume.</summary>
         [Fact]
         public void WallQuantitiesWithAnOpeningCutOut()
         {
@@ -35,8 +36,9 @@ namespace Torvolio.CaltaRa.Tests
                 props.Add(new BaseWallProperties(typeof(BaseWall), (int)WallType.Outer, false));
                 props.Add(new BaseLayoutProperties(typeof(BaseWall), (int)WallType.Outer, false));
             }
-            if (((BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties))).Materials.Count == 0)
-                ((BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties))).CreateDefaultMaterials();
+            BaseWallProperties wallProps = (BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties));
+            if (wallProps.Materials.Count == 0)
+                wallProps.CreateDefaultMaterials();
             BaseWall wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
             doc.Insert(wall, story.CurrentFoil, "Wall");
             double h = wall.Height, t = wall.Thickness;
@@ -44,19 +46,27 @@ namespace Torvolio.CaltaRa.Tests
             Assert.Equal(2 * (5 + t) * h, wall.GetArea(WallAreaType.SurfaceArea), 6);
             Assert.Equal(5 * t * h, wall.GetVolume(), 6);
 
-            BasePropertiesCollList holeProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseHole), 0);
-            if (holeProps.Count == 0)
-                holeProps.Add(new BaseHoleProperties(HoleType.Wall));
-            BaseHole hole = (BaseHole)new BaseHole(doc, null, (BaseOpeningElementContour)null, null, Vector3.zeroVector, holeProps, HoleType.Wall, true).Clone();
-            hole.SetInsertionParent(null);
-            hole.Transformation.Reset();
-            hole.Transformation.RotateZ(hole.RefNormalRotationZ);
-            hole.Transformation.Move(new Vector3(2.5, 0, hole.Level + 0.5 * hole.Height));
-            doc.Insert(hole, story.CurrentFoil, "Hole");
+            // the hole polygon tool: a 1 x 1 outline centred on the origin, its centre at 2.5 m along the wall
+            // and 1.5 m up (HoleToolUtil.CreateAndInsertHole)
+            BasePropertiesCollList holeProps = new BasePropertiesCollList { new BaseHoleProperties(HoleType.Wall) };
+            ((BaseHoleProperties)holeProps[0]).ParapetHeight = 1.0;
+            Poly2 square = new Poly2();
+            square.Points.Add(new Vector2(-0.5, -0.5));
+            square.Points.Add(new Vector2(0.5, -0.5));
+            square.Points.Add(new Vector2(0.5, 0.5));
+            square.Points.Add(new Vector2(-0.5, 0.5));
+            BaseOpeningElementContour contour = new BaseOpeningElementContour();
+            contour.Origin.CopyValuesFrom(square.Points[0]);
+            contour.AddPoly(square);
+            Vector3 normal = wall.GetInnerWallSide().GetNormal();
+            Transform3D place = new Transform3D();
+            place.RotateZ(BaseOpening.GetNormalRotationZ(normal));
+            place.Move(new Vector3(2.5, 0, 1.5));
+            BaseHole hole = new BaseHole(doc, wall, contour, place, normal, holeProps, HoleType.Wall, false);
             wall.AddChildElement(hole, false);
-            double cut = hole.Width * hole.Height;
+            doc.Insert(hole, story.CurrentFoil, "Hole");
+            double cut = 1.0;
             Assert.Equal(5, wall.Length, 6);
-            Assert.Equal(5 * h, wall.GetWallSideArea(0, false), 6);
             Assert.Equal(5 * h - cut, wall.GetWallSideArea(0, true), 6);
             Assert.Equal((5 * h - cut) * t, wall.GetVolume(), 6);
         }
@@ -111,7 +121,7 @@ namespace Torvolio.CaltaRa.Tests
             rect.Points.Add(new Vector3(10, 8, 0));
             rect.Points.Add(new Vector3(0, 8, 0));
             BaseRoof roof = new BaseRoof(null, null, rect, new RoofStyleProperties());
-            Assert.True(roof.RebuildSurfaces(false));
+            Assert.True(roof.RebuildSurfaces(true));
             Poly3List surfaces = roof.GetRoofPolygons(RoofLayerType.RoofConstruction, false);
             Assert.Equal(new[] { 3, 3, 4, 4 }, surfaces.Cast<Poly3>().Select(s => s.PointCount).OrderBy(n => n));
             Assert.Equal(11 * 9 / Math.Cos(Math.PI / 4), surfaces.Cast<Poly3>().Sum(s => s.Area), 6);

@@ -184,6 +184,11 @@ namespace Torvolio.CyMath.Tests
       Assert.Equal(3.0, 1 * toEdge[0, 0] + 4 * toEdge[1, 0] + toEdge[3, 0], 9);
       Assert.Equal(0.0, 1 * toEdge[0, 1] + 4 * toEdge[1, 1] + toEdge[3, 1], 9);
       Assert.True(new Matrix4(toEdge).Inverse().MultPoint(new Vector3(3, 0, 0)).NearEqual(new Vector3(1, 4, 0)));
+
+      // Points turn the way the matrices do (Solid turns its faces and itself together).
+      Vector3 q = new Vector3(1, 4, 0);
+      q.Rotate(new Vector3(1, 1, 0), Vector3.unitZ, Math.Atan2(3, 0));
+      Assert.True(q.NearEqual(new Vector3(4, 1, 0)));
     }
 
     [Fact]

@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             return keyDown;
         }
 
-        public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
+        public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
         {
             // Only the right button reaches the base handler; points are taken through the base
             // class, not on release here.

@@ -1460,5 +1460,121 @@ namespace Torvolio.CyCore.Cursors
         }
 
         #endregion
+
+        #region Dimension drawing and 3D removal
+
+        /// <summary>
+        /// Removes the cursor's 3D object from every 3D view of the tool's document.
+        /// </summary>
+        public virtual void ClearCursor3D()
+        {
+            if (visuObject == null || tool == null || tool.Document == null)
+                return;
+
+            foreach (IView view in tool.Document.Views)
+            {
+                ViewMap3D viewMap3D = view.ViewMap as ViewMap3D;
+                if (viewMap3D != null)
+                    viewMap3D.RemoveVisuObject(visuObject, false);
+            }
+        }
+
+        /// <summary>
+        /// Draws arrow heads of <paramref name="size"/> pixels at both ends of a dimension line:
+        /// filled triangles or two strokes; with <paramref name="outwards"/> the tips point away
+        /// from the line's middle, else towards it.
+        /// </summary>
+        protected void DrawArrows2D(ViewMap2D viewMap, Graphics graphics, Torvolio.CyMath.Geo3D.Line3 line, Brush brush, int size, bool filled, bool outwards)
+        {
+            if (viewMap == null || graphics == null || line == null)
+                return;
+
+            Point p1 = viewMap.WCtoDC(line.p1);
+            Point p2 = viewMap.WCtoDC(line.p2);
+            double dx = p2.X - p1.X;
+            double dy = p2.Y - p1.Y;
+            double length = Math.Sqrt(dx * dx + dy * dy);
+            if (length < 1.0)
+                return;
+            dx /= length;
+            dy /= length;
+
+            using (Pen pen = new Pen(brush))
+            {
+                // at p2 "away from the middle" is the line's direction, at p1 the opposite
+                DrawArrowHead2D(graphics, pen, brush, p2, outwards ? dx : -dx, outwards ? dy : -dy, size, filled);
+                DrawArrowHead2D(graphics, pen, brush, p1, outwards ? -dx : dx, outwards ? -dy : dy, size, filled);
+            }
+        }
+
+        private static void DrawArrowHead2D(Graphics graphics, Pen pen, Brush brush, Point tip, double dx, double dy, int size, bool filled)
+        {
+            // the head's base lies size pixels behind the tip, a third of size to either side
+            double bx = tip.X - dx * size;
+            double by = tip.Y - dy * size;
+            double nx = -dy * size / 3.0;
+            double ny = dx * size / 3.0;
+            PointF[] head = new PointF[]
+            {
+                new PointF((float)(bx + nx), (float)(by + ny)),
+                new PointF(tip.X, tip.Y),
+                new PointF((float)(bx - nx), (float)(by - ny))
+            };
+            if (filled)
+                graphics.FillPolygon(brush, head);
+            else
+                graphics.DrawLines(pen, head);
+        }
+
+        /// <summary>
+        /// Writes the length of a dimension line at its middle, as the single measures write it,
+        /// turned along the line (or level with <paramref name="keepHorizontal"/>), on the line's
+        /// left side with <paramref name="leftSide"/>, else on its right side. A null font: Arial 8.
+        /// </summary>
+        public static void DrawMeasureText(ViewMap2D viewMap, Graphics graphics, Torvolio.CyMath.Geo3D.Line3 line, Font font, Brush brush, bool keepHorizontal, bool leftSide)
+        {
+            if (viewMap == null || graphics == null || line == null)
+                return;
+
+            Point p1 = viewMap.WCtoDC(line.p1);
+            Point p2 = viewMap.WCtoDC(line.p2);
+            double dx = p2.X - p1.X;
+            double dy = p2.Y - p1.Y;
+            if (Math.Sqrt(dx * dx + dy * dy) < 1.0)
+                return;
+
+            Measurement.MeasureProperties props = Application.BaseProps.FindBaseProperties(typeof(Measurement.BMeasure), (int)Measurement.MeasureType.Single) as Measurement.MeasureProperties;
+            double worldLength = line.Length;
+            string text = props != null ? props.GetFormatedText(worldLength) : Util.Round(worldLength, 3).ToString();
+
+            // the text reads from left to right: a line pointing left is turned round
+            double angle = Math.Atan2(dy, dx) * 180.0 / Math.PI;
+            if (angle > 90.0 || angle <= -90.0)
+            {
+                angle += 180.0;
+                leftSide = !leftSide;
+            }
+
+            Font usedFont = font ?? new Font("Arial", 8);
+            try
+            {
+                SizeF size = graphics.MeasureString(text, usedFont);
+                System.Drawing.Drawing2D.GraphicsState state = graphics.Save();
+                graphics.TranslateTransform((float)((p1.X + p2.X) / 2.0), (float)((p1.Y + p2.Y) / 2.0));
+                if (!keepHorizontal)
+                    graphics.RotateTransform((float)angle);
+                // screen y points down: the left side of the (turned) line is above it
+                float y = leftSide ? -size.Height : 0f;
+                graphics.DrawString(text, usedFont, brush, -size.Width / 2f, y);
+                graphics.Restore(state);
+            }
+            finally
+            {
+                if (font == null)
+                    usedFont.Dispose();
+            }
+        }
+
+        #endregion
     }
 }

@@ -256,6 +256,15 @@ namespace Torvolio.CyCore.Export
 
         #endregion
 
+        /// <summary>
+        /// Sets the template a report type starts with, unless the saved defaults already name one.
+        /// </summary>
+        protected void InitializeTemplateFile(string fileName)
+        {
+            if (string.IsNullOrEmpty(this.templateFile))
+                this.TemplateFile = fileName;
+        }
+
         #region Static Methods
         /// <summary>
         /// The two paths go through their property setters rather than the fields. Setting

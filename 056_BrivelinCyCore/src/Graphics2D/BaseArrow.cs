@@ -15,9 +15,19 @@ namespace Torvolio.CyCore.Graphics2D
 	[Serializable]
 	public class BaseArrow : BasePoly
 	{
+		/// <summary>
+		/// The outline and fill are held as the polygon's own properties; the arrow's measures and
+		/// points are held beside them.
+		/// </summary>
 		public BaseArrow(Document doc, bool viewSpecific, Poly3 poly, BaseArrowProperties properties)
-			: base(doc, viewSpecific, poly, properties)
+			: base(doc, viewSpecific, poly, new Filled2DProperties(properties))
 		{
+			this.objectProps.Add((BaseArrowProperties)properties.Clone());
+		}
+
+		public BaseArrowProperties ArrowProps
+		{
+			get { return this.objectProps.GetTypedObject(typeof(BaseArrowProperties)) as BaseArrowProperties; }
 		}
 
 		public BaseArrow(BaseArrow source)

@@ -194,10 +194,18 @@ namespace Torvolio.CyCore.PlugIn
 
 		public eToolBarSetting ToolBarSetting { get; set; }
 
+		private Type attachedBaseObjectType;
+		private int attachedBaseObjectSubType;
+
 		/// <summary>
-		/// The kind of base object the tool makes (it is enabled when objects of that kind may be made).
+		/// Sets the kind (type and sub type) of base object the tool makes (it is enabled when objects
+		/// of that kind may be made).
 		/// </summary>
-		public Type AttachToBaseObjectType { get; set; }
+		public void AttachToBaseObjectType(Type type, int subType = 0)
+		{
+			this.attachedBaseObjectType = type;
+			this.attachedBaseObjectSubType = subType;
+		}
 
 		public object Tag { get; set; }
 
@@ -239,9 +247,9 @@ namespace Torvolio.CyCore.PlugIn
 		/// </summary>
 		public void EnsureObjectVisibility(IView view)
 		{
-			if (this.AttachToBaseObjectType != null)
+			if (this.attachedBaseObjectType != null)
 			{
-				Tool.EnsureVisibiliy(view, this.AttachToBaseObjectType);
+				Tool.EnsureVisibiliy(view, this.attachedBaseObjectType);
 			}
 		}
 
@@ -251,13 +259,13 @@ namespace Torvolio.CyCore.PlugIn
 		/// </summary>
 		public void DefaultRightClickHandler()
 		{
-			if (this.AttachToBaseObjectType == null)
+			if (this.attachedBaseObjectType == null)
 			{
 				return;
 			}
 			foreach (BaseProperties properties in Application.BaseProps)
 			{
-				if (properties.BaseObjectType == this.AttachToBaseObjectType)
+				if (properties.BaseObjectType == this.attachedBaseObjectType && properties.BaseObjectSubType == this.attachedBaseObjectSubType)
 				{
 					properties.ShowDialog();
 					return;
@@ -290,7 +298,8 @@ namespace Torvolio.CyCore.PlugIn
 			this.FirstInGroup = source.FirstInGroup;
 			this.IsHiddenByDefault = source.IsHiddenByDefault;
 			this.ToolBarSetting = source.ToolBarSetting;
-			this.AttachToBaseObjectType = source.AttachToBaseObjectType;
+			this.attachedBaseObjectType = source.attachedBaseObjectType;
+			this.attachedBaseObjectSubType = source.attachedBaseObjectSubType;
 			this.Tag = source.Tag;
 			this.RibbonGroup = source.RibbonGroup;
 			this.DisplayStyle = source.DisplayStyle;

@@ -36,6 +36,11 @@ namespace Torvolio.CyCore.Serialization
 			get { return "CysLoader"; }
 		}
 
+		/// <summary>
+		/// The logical name of the symbol file read last (from its preview chunk); null when it holds none.
+		/// </summary>
+		public string LogicalName { get; private set; }
+
 		public virtual FileTypeDescriptionList SupportedFileTypes
 		{
 			get { return this.supportedFileTypes; }
@@ -87,6 +92,7 @@ namespace Torvolio.CyCore.Serialization
 		/// </summary>
 		public virtual PersistentSymbol LoadSymbol(string fileName)
 		{
+			LogicalName = null;
 			try
 			{
 				using (FileStream stream = new FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.Read))
@@ -108,6 +114,15 @@ namespace Torvolio.CyCore.Serialization
 						context.CurrentLoader = this;
 						context.FileVersionHigh = file.Header.VersionHigh;
 						context.FileVersionLow = file.Header.VersionLow;
+					}
+
+					// The logical name is kept in the preview chunk (see the catalog's logical symbol name dialog).
+					FileChunk previewChunk = file.LocateChunk(TorvolioChunkIDs.CYG_CHUNK_ID_PREVIEW);
+					if (previewChunk != null)
+					{
+						string logicalName;
+						TorvolioFile.DecodePreviewChunk(previewChunk, out logicalName);
+						LogicalName = logicalName;
 					}
 
 					FileChunk chunk = file.LocateChunk(TorvolioChunkIDs.CYG_CHUNK_ID_SYMBOL);

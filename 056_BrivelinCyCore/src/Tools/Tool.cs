@@ -1197,6 +1197,16 @@ namespace Torvolio.CyCore.Tools
 		}
 
 
+		/// <summary>
+		/// Takes over the object a nested tool chose (handed over as ResultingObject, after
+		/// OnDataReceived); the tool's result decides whether it goes on. The base takes nothing.
+		/// </summary>
+		public virtual Result TransferObject()
+		{
+			return Result.GoOn;
+		}
+
+
 		public virtual void ToggleInputMode()
 		{
 			try
@@ -1809,7 +1819,7 @@ namespace Torvolio.CyCore.Tools
 		}
 
 
-		protected void UpdateCurrentFields(
+		protected virtual void UpdateCurrentFields(
 			IViewMapGeo newViewMap, Int32 newMousePosX, Int32 newMousePosY)
 		{
 			currentViewMap = newViewMap;

@@ -103,6 +103,11 @@ namespace Torvolio.CyCore.Tools
 
 				next.OnDataReceived(result);
 				next.OnActivate();
+				// ... and the tool below takes it over.
+				if (result == Tool.Result.Object)
+				{
+					this.Handle(next.TransferObject());
+				}
 				// A point construction tool hands its point to the tool it was started from.
 				if (result == Tool.Result.Point && tool.CurrentPoint != null)
 				{

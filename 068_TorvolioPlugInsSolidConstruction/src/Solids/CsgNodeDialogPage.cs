@@ -7,9 +7,7 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 
 using Torvolio.CaltaRa.Elements.SolidConstruction;
-using Torvolio.CaltaRa.Material;
 
-using Torvolio.CySolid.Part;
 using Torvolio.CySolid.Csg;
 
 namespace Torvolio.PlugIns.SolidConstruction.Solids

@@ -10,7 +10,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 
 using Torvolio.CaltaRa.Elements.SolidConstruction;
-using Torvolio.CaltaRa.Material;
 
 using Torvolio.CySolid.Csg;
 

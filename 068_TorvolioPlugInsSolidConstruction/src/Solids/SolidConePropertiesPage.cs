@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using Torvolio.CaltaRa.Elements.SolidConstruction;
-using Torvolio.CaltaRa.WallUtils;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyPlugIn;

@@ -2,8 +2,6 @@ using System.Drawing;
 using System.Windows.Forms;
 
 using Torvolio.PrilaZo;
-using Torvolio.CyMath.Matrix;
-using Torvolio.CyMath.Vector;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Dialogs;

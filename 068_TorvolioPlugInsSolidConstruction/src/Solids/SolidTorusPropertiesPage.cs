@@ -6,7 +6,6 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 	using System.Windows.Forms;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyGUI.Controls;
-	using Torvolio.CyGUI.PlugIns;
 	using Torvolio.PrilaZo;
 	using Torvolio.CaltaRa.Elements.SolidConstruction;
 	using Torvolio.CySolid;

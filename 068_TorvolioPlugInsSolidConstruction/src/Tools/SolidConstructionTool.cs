@@ -7,7 +7,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Controls;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Geo;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;

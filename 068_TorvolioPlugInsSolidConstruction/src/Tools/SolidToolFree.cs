@@ -11,10 +11,8 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CySolid.Csg;
-using Torvolio.CaltaRa.Elements.BuildingShell;
 using Torvolio.CyVisu.Public;
 using Torvolio.PrilaZo;
-using Torvolio.CaltaRa.Construction;
 using Torvolio.CaltaRa.Elements.Terrain;
 using Torvolio.CaltaRa.Elements.PathConstruction;
 

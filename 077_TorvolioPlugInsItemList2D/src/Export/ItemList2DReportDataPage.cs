@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             // Guards against re-entry while values are pushed into the controls. A nested call
             // reports success without touching the data.
             if (updatingDialogData)
-                return UpdateDialogDataResult.Success;
+                return UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             if (data == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataIsNotValid;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             UpdateDialogDataResult updResult;
@@ -84,12 +84,12 @@ namespace Torvolio.PlugIns.ItemList2D.Export
                 // The checked index is cast as is, so the items must keep the enum order.
                 data.SearchOptions = (ItemList2DSearchOptions)rbAlleKomponent.CheckedIndex;
 
-                updResult = UpdateDialogDataResult.UpdateSuccess;
+                updResult = UpdateDialogDataResult.DataValidated;
             }
             else
             {
                 rbAlleKomponent.CheckedIndex = (int)data.SearchOptions;
-                updResult = UpdateDialogDataResult.UpdateFromSource;
+                updResult = UpdateDialogDataResult.DialogUpdated;
             }
 
             updatingDialogData = false;

@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             List<ItemList2DExportInfo> reportList = new List<ItemList2DExportInfo>();
             //Initalisieren der Environment
             BEnvironment env = AECManager.GetEnvironment(Application.ActiveDocument);
-            // Without an environment this returns IllegalArgument before anything is written or
+            // Without an environment this returns NoData before anything is written or
             // any export file is asked for.
             if (env != null)
             {
@@ -241,18 +241,18 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             }
             else 
             {   
-                return ExportError.IllegalArgument;             
+                return ExportError.NoData;             
             }
             // Assigned before base.Write so the collected rows, possibly none, are in place when
             // it runs.
             genericExportList = reportList;
 
-            // Only silent mode checks the export file here. Without one, the write stops before
+            // Only the export (printer) mode asks for the export file here. Without one, the write stops before
             // any output.
-            if (exportMode == ExportMode.Silent)
+            if (exportMode == ExportMode.Printer)
             {
                 if (!GetExportFile())
-                    return ExportError.ExportFileNotSet;
+                    return ExportError.UserAborted;
             }
 
 

@@ -186,8 +186,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 		/// <summary>
 		/// Picks the step count whose rise and run best fit 2 * rise + run = 0.63, starting from
 		/// risers of about 0.1 and removing one per pass while the deviation keeps shrinking.
-		/// Example: height 2.8, len 3.5 starts at 29 and stops near 17, where 2 * 0.165 + 0.22 is
-		/// close to 0.63. Returns false when the height gives fewer than two risers.
+		/// Example: height 2.8, len 3.5 starts at 29 and stops at 15, where 2 * 0.187 + 0.25 is
+		/// closest to 0.63. Returns false when the height gives fewer than two risers.
 		/// </summary>
 		public static bool ComputeOptimumRiseToRunRatio(double height, double len, out int cntSteps, out double heightStep, out double going)
 		{
