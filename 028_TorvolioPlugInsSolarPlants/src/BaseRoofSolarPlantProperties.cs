@@ -3,17 +3,13 @@ using System.Collections.Generic;
 using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.CyCore.Export;
-using Torvolio.CyCore.IO;
-using Torvolio.CyCore.Num;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements.RoofPanels;
-using Torvolio.CaltaRa.Util;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.PlugIns.SolarPlants;
-using Torvolio.PlugIns.SolarPlants.Operators;
 using Torvolio.PlugIns.SolarPlants.Plants;
 using Torvolio.PlugIns.SolarPlants.Tools;
 using Torvolio.PlugIns.SolarPlants.PartsList;
@@ -23,15 +19,9 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.XMLClasses;
 using Torvolio.CyMath.Collections;
 using System.Linq;
 using System.IO;
-using Torvolio.CyMath.Surface;
-using Torvolio.PlugIns.SolarPlants.CreateOverview;
-using Torvolio.PlugIns.SolarPlants.CreateTable;
-using Torvolio.PrilaZo.Xml;
-using Torvolio.CyGUI.Controls.ContextDropDown;
 
 namespace Torvolio.PlugIns.SolarPlants
 {

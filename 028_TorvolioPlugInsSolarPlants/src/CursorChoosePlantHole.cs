@@ -3,10 +3,8 @@ using System.Drawing;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CySolid.Base;
 using Torvolio.CyVisu;
 using Torvolio.CyMath;
-using Torvolio.CyGUI.Tools.Standard;
 using Torvolio.CyCore.Tools;
 
 namespace Torvolio.PlugIns.SolarPlants

@@ -1,5 +1,6 @@
 namespace Torvolio.Plugins.Terrain
 {
+    using Torvolio.CyCore;
     using Torvolio.CyCore.Cursors;
     using Torvolio.CyCore.Tools;
     using Torvolio.CyMath;

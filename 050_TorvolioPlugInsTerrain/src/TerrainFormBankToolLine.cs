@@ -23,7 +23,7 @@ namespace Torvolio.Plugins.Terrain
     {
         private TerrainFormBankProperties m_FormBankProps = null;
 
-        public TerrainFormBankToolLine(Document doc, BFoil foil, string undoText, Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
+        public TerrainFormBankToolLine(Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
             : base(doc, foil, undoText, cursor, exclusiveMode, 2)
         {
             // A cursor passed in by the caller is kept; only a null one is replaced with the

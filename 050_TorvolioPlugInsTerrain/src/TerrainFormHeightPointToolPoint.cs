@@ -12,6 +12,7 @@ using Torvolio.PrilaZo;
 using System;
 using System.Text;
 using System.Windows.Forms;
+using Cursor = Torvolio.CyCore.Cursors.Cursor;
 
 namespace Torvolio.Plugins.Terrain
 {

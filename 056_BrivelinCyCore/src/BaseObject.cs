@@ -609,6 +609,19 @@ namespace Torvolio.CyCore
 		#region dialog data
 
 		/// <summary>
+		/// The dialog works on the object's properties objects (<see cref="Properties"/>): a deep copy
+		/// of them, or a new list of the same objects.
+		/// </summary>
+		public override IList GetDataFromObject(bool deepCopyDataObjects)
+		{
+			if (deepCopyDataObjects)
+			{
+				return this.objectProps.Copy();
+			}
+			return (BasePropertiesCollList)this.objectProps.Clone();
+		}
+
+		/// <summary>
 		/// Applies the data unless a subscriber of <see cref="ApplyingData"/> cancels, then fires
 		/// <see cref="AppliedData"/>.
 		/// </summary>
@@ -621,7 +634,12 @@ namespace Torvolio.CyCore
 				return false;
 			}
 
-			bool result = base.ApplyDataToObject(modifiedDataObjects, eventArgs);
+			// The dialog data are the object's properties objects (GetDataFromObject), matched by position.
+			bool result = modifiedDataObjects != null && modifiedDataObjects.Count == this.objectProps.Count;
+			for (int i = 0; result && i < modifiedDataObjects.Count; i++)
+			{
+				this.objectProps[i].CopyValuesFrom((CyDialogData)modifiedDataObjects[i]);
+			}
 			this.FireAppliedData(new AppliedDataEventArgs(modifiedDataObjects, eventArgs));
 			return result;
 		}
@@ -635,7 +653,9 @@ namespace Torvolio.CyCore
 				return false;
 			}
 
-			bool result = base.ApplyDataToObject(modifiedData, eventArgs);
+			bool result = modifiedData != null && modifiedData.DataIndex < this.objectProps.Count;
+			if (result)
+				this.objectProps[modifiedData.DataIndex].CopyValuesFrom(modifiedData);
 			this.FireAppliedData(new AppliedDataEventArgs(modifiedData, eventArgs));
 			return result;
 		}

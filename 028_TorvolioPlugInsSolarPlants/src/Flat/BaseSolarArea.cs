@@ -34,8 +34,6 @@ using Torvolio.PlugIns.SolarPlants.Flat.Flex;
 using Torvolio.PlugIns.SolarPlants.Flat.FlatBase;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
 using Torvolio.PlugIns.SolarPlants.Flat.Internals;
-using Torvolio.PlugIns.SolarPlants.Flat.TrayCabling;
-using Torvolio.PlugIns.SolarPlants.LineSolar.BaseData;
 using Torvolio.PlugIns.SolarPlants.PartsList;
 using Torvolio.PlugIns.SolarPlants.Resources;
 using Torvolio.CySolid;

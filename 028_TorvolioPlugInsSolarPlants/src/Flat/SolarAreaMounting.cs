@@ -2,22 +2,15 @@ using Torvolio.CyMath;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.PrilaZo;
-using Torvolio.CaltaRa.Loads;
 using Torvolio.CyMath.Collections;
-using Torvolio.CaltaRa.Gas.Attributes;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.PlugIns.SolarPlants.Flat.Internals;
-using Torvolio.CaltaRa.Plants.Settings;
-using Torvolio.CaltaRa.Conversion;
-using Torvolio.PrilaZo.Localization;
 using Torvolio.PlugIns.SolarPlants.Plants;
 using Torvolio.CyVisu;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Settings;
 using System;
-using Torvolio.CaltaRa.Plants;
-using Torvolio.CyGUI.Geo3d.Landscape;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat
 {

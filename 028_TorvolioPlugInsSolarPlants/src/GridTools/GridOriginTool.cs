@@ -2,10 +2,8 @@ using System;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Snap;
 using Torvolio.CyCore.Tools;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Tools;
 using Torvolio.CyMath;
 
 using Torvolio.PlugIns.SolarPlants;

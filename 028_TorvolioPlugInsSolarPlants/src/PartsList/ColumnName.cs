@@ -1,7 +1,6 @@
 using System.Runtime.CompilerServices;
 using Torvolio.CyCore.Export;
 using Torvolio.CyMath;
-using Torvolio.PrilaZo.Localization;
 using Torvolio.PlugIns.SolarPlants.Plants;
 using Torvolio.PlugIns.SolarPlants.Resources;
 

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using Torvolio.CaltaRa.Data;
 using Torvolio.CaltaRa.Elements.RoofPanels;
 using Torvolio.CyCore.Export;
 using Torvolio.CyMath;

@@ -8,7 +8,6 @@ using Infragistics.Win.UltraWinDock;
 using FenviVan.MelvaTix.Elements.Roof;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Export;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CaltaRa;

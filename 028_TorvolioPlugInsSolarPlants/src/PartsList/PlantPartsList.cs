@@ -1,6 +1,5 @@
 using Torvolio.CyCore;
 using Torvolio.CyCore.Export;
-using Torvolio.PrilaZo.Localization;
 using Torvolio.PlugIns.SolarPlants.Plants;
 using Torvolio.PlugIns.SolarPlants.Resources;
 

@@ -7,10 +7,7 @@ using Torvolio.PrilaZo.Attributes;
 using System.Drawing;
 using Torvolio.CaltaRa;
 using System.ComponentModel;
-using Torvolio.PlugIns.SolarPlants.Elements;
 using System.Windows.Forms;
-using Torvolio.CyCore.Scales;
-using Torvolio.CyCore.Base;
 using Torvolio.PlugIns.SolarPlants.Resources;
 namespace Torvolio.PlugIns.SolarPlants.PartsList
 {

@@ -1,13 +1,11 @@
 using System;
 using Torvolio.CyCore.Export;
-using Torvolio.CyCore.PartsList;
 using System.Runtime.Serialization;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.CyCore.Base;
 
 namespace Torvolio.PlugIns.SolarPlants.PartsList
 {

@@ -8,7 +8,6 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Base.Resources;
 using Torvolio.CyGUI.Controls;
 
 namespace Torvolio.PlugIns.SolarPlants.Plants

@@ -1,13 +1,10 @@
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Snaps;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements.RoofPanels;
-using Torvolio.CaltaRa.Tools;
-using Torvolio.CaltaRa.Tools.GeoInput;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;
 using Torvolio.PlugIns.SolarPlants.PartsList;

@@ -4,20 +4,11 @@ using System.Resources;
 using System.Security.Permissions;
 using System.Windows.Forms;
 
-using Torvolio.CyCore.Permissions;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Commands;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Arguments;
-using Torvolio.PrilaZo.Options;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.RoofPanels;
-using Torvolio.CaltaRa.Elements.Roofs;
-using Torvolio.CaltaRa.Mathematic;
-using Torvolio.CySolid.Base;
-using Torvolio.PlugIns.SolarPlants.MetaClasses;
-using Torvolio.CyCore.Applications;
 
 namespace Torvolio.PlugIns.SolarPlants.Plants
 {

@@ -4,7 +4,6 @@ using System.Windows.Forms;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyGUI.Base.Resources;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.RoofPanels;

@@ -5,7 +5,6 @@ using System.Resources;
 using System.Windows.Forms;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Layers;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;

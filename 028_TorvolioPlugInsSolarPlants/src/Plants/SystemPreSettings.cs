@@ -6,11 +6,9 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CaltaRa.Elements.RoofPanels;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PrilaZo.Reflection;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PrilaZo.Serialization;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Base.Resources;
 using Torvolio.CyGUI.Controls;
 
 using Torvolio.PlugIns.SolarPlants.PartsList;

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.ViewVariation;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;

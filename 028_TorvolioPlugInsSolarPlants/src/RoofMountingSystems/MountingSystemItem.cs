@@ -2,14 +2,11 @@ using System;
 using System.Runtime.Serialization;
 using System.Security.Permissions;
 
-using Torvolio.CaltaRa.Base;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Arguments;
 using Torvolio.PrilaZo.Attributes;
-using Torvolio.PlugIns.SolarPlants.MetaClasses;
 using Torvolio.PlugIns.SolarPlants.PartsList;
 using Torvolio.CyMath;
 

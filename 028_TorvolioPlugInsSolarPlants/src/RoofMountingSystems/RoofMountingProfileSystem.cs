@@ -4,22 +4,13 @@ using System.Runtime.Serialization;
 using System.Security.Permissions;
 
 using Torvolio.CaltaRa.Elements.RoofPanels;
-using Torvolio.CaltaRa.Mathematic;
-using Torvolio.CyCore.Applications;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Common;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Math3D;
-using Torvolio.CySolid.Base.EHSXMLDataClasses;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Collections;
-using Torvolio.PrilaZo.Options;
 using Torvolio.CyVisu;
-using Torvolio.PlugIns.SolarPlants.MetaClasses;
-using Torvolio.CySolid.Initialize;
-using Torvolio.CaltaRa.Base;
 
 namespace Torvolio.PlugIns.SolarPlants.RoofMountingSystems
 {

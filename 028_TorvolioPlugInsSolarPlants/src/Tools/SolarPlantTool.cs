@@ -8,13 +8,11 @@ using Torvolio.CySolid;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Windows.Forms;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.ErrorHandling;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Optimize;
 
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
@@ -23,19 +21,13 @@ using Torvolio.CyGUI.Base;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Attributes.Common;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.CategoryDomains;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.CategoryDomains.Common;
-using Torvolio.CyCore.Attributes.Common.LayerDef;
 
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Elements.Containers;
 using Torvolio.CaltaRa.Elements.RoofPanels;
 using Torvolio.CaltaRa.Collections;
 

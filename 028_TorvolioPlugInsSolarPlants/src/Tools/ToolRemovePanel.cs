@@ -6,32 +6,24 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements.RoofPanels;
-using Torvolio.CaltaRa.Elements.Containers;
-using Torvolio.CaltaRa.PlanarCurves;
 
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.CategoryDomains.Common;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Optimize;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Windows.Forms;
 using Torvolio.PrilaZo.Configuration;
-using Torvolio.PrilaZo.ErrorHandling;
-using Torvolio.PrilaZo.MultiLanguageText;
 
 using Torvolio.CySolid;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Elements;
 using Torvolio.CyVisu.Public;
 
 using Torvolio.PlugIns.SolarPlants.Plants;

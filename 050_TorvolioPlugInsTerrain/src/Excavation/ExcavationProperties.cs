@@ -37,12 +37,12 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     /// Cut records for buildings, foundations, strip foundations and subtraction bodies, rebuilt
     /// from scratch by SetExcavationelements.
     /// </summary>
-    List<TerrainElementProperties> excavationelements;
+    List<ExcavationItem> excavationelements;
     /// <summary>
     /// Cut records for terrain elements that provide their own area and volume, filled by
     /// SetExcavationelements2.
     /// </summary>
-    List<TerrainElementProperties> excavationelements2;
+    List<ExcavationItem> excavationelements2;
     internal TorvolioPreview preview3d;
     internal TorvolioPreview preview3d2;
     ISceneNode previewnode;
@@ -58,12 +58,12 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     }
 
 
-    internal List<TerrainElementProperties> Excavationelements
+    internal List<ExcavationItem> Excavationelements
     {
       get { return excavationelements; }
       set { excavationelements = value; }
     }
-    internal List<TerrainElementProperties> Excavationelements2
+    internal List<ExcavationItem> Excavationelements2
     {
       get { return excavationelements2; }
       set { excavationelements2 = value; }
@@ -243,7 +243,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     {
       BaseTerrain terrain = null;
       VolumeResult terrainvolume = null;
-      Excavationelements = new List<TerrainElementProperties>();
+      Excavationelements = new List<ExcavationItem>();
 
 
       foreach (var elem in Application.ActiveDocument.FoilShell.BaseObjectList)
@@ -293,7 +293,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
             {
               double AreaForBuilding = s.GetArea(null);
               
-              Excavationelements.Add(new TerrainElementProperties(s.ObjectGuid, intersection, typeof(BBuilding), outlinesolid,
+              Excavationelements.Add(new ExcavationItem(s.ObjectGuid, intersection, typeof(BBuilding), outlinesolid,
                 s.Props.ObjectName, AreaForBuilding));
             }
           }
@@ -340,7 +340,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
 
             if (intersect.Volume() > 0.00001d)
             {
-              TerrainElementProperties element = new TerrainElementProperties(story.Building.ObjectGuid, intersect, typeof(BaseFoundation), outline2,
+              ExcavationItem element = new ExcavationItem(story.Building.ObjectGuid, intersect, typeof(BaseFoundation), outline2,
                 name, f.GetArea(null));
               // Marked as a base plate only when the foundation type is BasePlate.
               element.IsBasePlate = f.FoundationProps.FoundationType == Torvolio.CaltaRa.Elements.Foundation.FoundationType.BasePlate;
@@ -390,7 +390,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
           if (result.Volume() > 0.00001d)
           {
             BStory story = AECManager.GetStoryFromFoil(f.Document, f.Foil);
-            Excavationelements.Add(new TerrainElementProperties(story.Building.ObjectGuid, result, typeof(BaseStripFoundation), outline2,
+            Excavationelements.Add(new ExcavationItem(story.Building.ObjectGuid, result, typeof(BaseStripFoundation), outline2,
             Torvolio.CaltaRa.ResourceHelper.GetString("strStripFoundationSingular") + " " + (j + 1).ToString(), f.GetArea()));
                         
           }
@@ -435,7 +435,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
             outline.SubtractSolid(intersection2);
             if (intersection2.Volume() > 0.00001d)
             {
-              Excavationelements.Add(new TerrainElementProperties(solidsub.FoilGuid, intersection2,typeof(BaseSolidSubtraction), outline, Strings.strSubstaction +
+              Excavationelements.Add(new ExcavationItem(solidsub.FoilGuid, intersection2,typeof(BaseSolidSubtraction), outline, Strings.strSubstaction +
                 (j + 1).ToString(), 0));
             }
 
@@ -453,7 +453,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     internal void SetExcavationelements2()
     {
       if (Excavationelements2 == null)
-        Excavationelements2 = new List<TerrainElementProperties>();
+        Excavationelements2 = new List<ExcavationItem>();
       else
         Excavationelements2.Clear();
 
@@ -488,7 +488,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
 
           // All records are typed as BaseSolidSubtraction; the cut body is the element's own
           // excavation solid, which may be null.
-          Excavationelements2.Add(new TerrainElementProperties(f.FoilGuid, exca.ExcavationSolid, typeof(BaseSolidSubtraction),
+          Excavationelements2.Add(new ExcavationItem(f.FoilGuid, exca.ExcavationSolid, typeof(BaseSolidSubtraction),
             result,
                             bp.ObjectName, area));
           

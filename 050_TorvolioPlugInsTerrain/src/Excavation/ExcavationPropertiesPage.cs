@@ -112,9 +112,9 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       {
         // The collections are built lazily; this page and the volumes page both rely on them
         // existing before reading.
-        if (props.CollectionSolids==null)
-          props.CreateCollectionSolids();
-        List<ExcavationBaseSolidCollecion> excavations = props.CollectionSolids;
+        if (props.Excavationelements==null)
+          { props.SetExcavationelements(); props.SetExcavationelements2(); }
+        List<ExcavationItem> excavations = props.Excavationelements;
        
         BFoil terrain = null;
         // When several terrains exist, the last one in the list wins.
@@ -139,7 +139,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
           treeExcavations.SelectedNode = rootNode;
           // A collection whose type matches none of these branches is left out of the tree and out
           // of the project total.
-          foreach (ExcavationBaseSolidCollecion excavationBaseSolidCollecion in excavations)
+          foreach (ExcavationItem excavationBaseSolidCollecion in excavations)
           {
             if (excavationBaseSolidCollecion.ExcavationType==typeof(BBuilding))
               AddToTreeArea(rootNode, excavationBaseSolidCollecion, typeof (BBuilding), Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingPlural"));
@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     /// creating that category node on first use. Category nodes are found by Name, so two
     /// categories sharing a display string would merge into one.
     /// </summary>
-    private void AddToTreeArea(TreeNode mainNode, ExcavationBaseSolidCollecion excavationBaseSolidCollecion, System.Type type, string name)
+    private void AddToTreeArea(TreeNode mainNode, ExcavationItem excavationBaseSolidCollecion, System.Type type, string name)
     {
       TreeNode node = new TreeNode(excavationBaseSolidCollecion.NameAndVolume);
       // Returns without adding, and without touching the total, when the type does not match.
@@ -267,7 +267,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       // This assumes the tree has a root; with no terrain the tree is empty and Nodes[0] throws.
       foreach (TreeNode node in GetNodes(treeExcavations.Nodes[0]))
       {
-        ExcavationBaseSolidCollecion collection = node.Tag as ExcavationBaseSolidCollecion;
+        ExcavationItem collection = node.Tag as ExcavationItem;
         if (collection!=null)
         {
           collection.Node.Material.BaseColor = inactiveColor;
@@ -279,7 +279,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       numCurrentVolume.Value = 0;
       foreach (TreeNode node in selectedNodes)
       {
-        ExcavationBaseSolidCollecion collection = node.Tag as ExcavationBaseSolidCollecion;
+        ExcavationItem collection = node.Tag as ExcavationItem;
         if (collection!=null)
         {
           numCurrentExcavation.Value += collection.Volume;
@@ -334,7 +334,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       ExcavationProperties props = (Data as ExcavationProperties);
       if (props !=null)
       {
-        props.terrainSolid.Visible = !chkHideTerrain.Checked;
+        props.PreviewNode.Visible = !chkHideTerrain.Checked;
         torvolioPreview1.Refresh();
       }
     }
@@ -354,7 +354,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
         foreach (TreeNode node1 in GetNodes(e.Node))
         {
           node1.Checked = e.Node.Checked;
-          ExcavationBaseSolidCollecion collection = node1.Tag as ExcavationBaseSolidCollecion;
+          ExcavationItem collection = node1.Tag as ExcavationItem;
           if (collection != null)
           {
             collection.Node.Visible = e.Node.Checked;

@@ -97,9 +97,9 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       ExcavationProperties props = Data as ExcavationProperties;
       if (props!=null)
       {
-        if (props.CollectionSolids==null)
-          props.CreateCollectionSolids();
-        List<ExcavationBaseSolidCollecion> excavations = props.CollectionSolids;
+        if (props.Excavationelements==null)
+          { props.SetExcavationelements(); props.SetExcavationelements2(); }
+        List<ExcavationItem> excavations = props.Excavationelements;
         // Area and volume are summed in the model's units; the unit tokens are only labels and do
         // not convert values.
         double volume = 0;
@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
         Unit volumeUnit = GlobalConfig.Units[(int)UnitType.eUTSize3];
         List<VolumeGridItem> items = new List<VolumeGridItem>();
         items.Add(new VolumeGridItem(Resources.Strings.strGridBuildingExcavation, 0.0, 0.0, String.Empty, String.Empty));
-        foreach (ExcavationBaseSolidCollecion excavation in excavations)
+        foreach (ExcavationItem excavation in excavations)
         {
           volume += excavation.Volume;
           area += excavation.Area;
@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
         volume = 0;
         area = 0;
         items.Add(new VolumeGridItem(Resources.Strings.strGridTerrainExcavation, 0.0, 0.0, String.Empty, String.Empty));
-        foreach (ExcavationBaseSolidCollecion excavation in props.terrainCollection)
+        foreach (ExcavationItem excavation in props.Excavationelements2)
         {
           // Terrain entries with near-zero volume are hidden and left out of the sum; building
           // entries are always listed.

@@ -35,7 +35,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     /// <summary>
     /// The single cut list for this dialog: buildings and subtraction bodies only.
     /// </summary>
-    List<TerrainElementProperties> excavationelements;
+    List<ExcavationItem> excavationelements;
 
     internal TorvolioPreview preview3d;
     /// <summary>
@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     }
     ISceneNode previewnode;
 
-    internal List<TerrainElementProperties> Excavationelements
+    internal List<ExcavationItem> Excavationelements
     {
       get { return excavationelements; }
       set { excavationelements = value; }
@@ -210,7 +210,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     {
       BaseTerrain terrain = null;
       VolumeResult terrainvolume = null;
-      Excavationelements = new List<TerrainElementProperties>();
+      Excavationelements = new List<ExcavationItem>();
 
 
       foreach (var elem in Application.ActiveDocument.FoilShell.BaseObjectList)
@@ -250,7 +250,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
             // Cuts of 0.00001 volume or less are ignored.
             if (intersection.Volume() > 0.00001d)
             {
-              Excavationelements.Add(new TerrainElementProperties(s.ObjectGuid, intersection, typeof(BBuilding), outlinesolid,
+              Excavationelements.Add(new ExcavationItem(s.ObjectGuid, intersection, typeof(BBuilding), outlinesolid,
                 s.Props.ObjectName, 0));
             }
           }
@@ -289,7 +289,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
             outline.SubtractSolid(intersection2);
             if (intersection2.Volume() > 0.00001d)
             {
-              Excavationelements.Add(new TerrainElementProperties(solidsub.FoilGuid, intersection2, typeof(BaseSolidSubtraction), outline, Strings.strSubstaction +
+              Excavationelements.Add(new ExcavationItem(solidsub.FoilGuid, intersection2, typeof(BaseSolidSubtraction), outline, Strings.strSubstaction +
                   (j + 1).ToString(), 0));
             }
 

@@ -9,7 +9,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;

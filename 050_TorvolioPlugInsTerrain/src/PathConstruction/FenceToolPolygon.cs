@@ -15,7 +15,6 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Geometry;

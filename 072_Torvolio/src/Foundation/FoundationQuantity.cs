@@ -5,7 +5,6 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.PlugIns.QuantitySurvey.BaseInformation;
 using Torvolio.PlugIns.QuantitySurvey.QuantityElements;

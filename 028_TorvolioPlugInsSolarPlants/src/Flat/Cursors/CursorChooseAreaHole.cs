@@ -3,12 +3,10 @@ using System.Drawing;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyGUI.Base.Internal;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.NumberFormatting;
 using Torvolio.PlugIns.SolarPlants.Flat.Tools;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors

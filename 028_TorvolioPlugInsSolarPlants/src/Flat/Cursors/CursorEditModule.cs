@@ -5,25 +5,13 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Base.Docking;
-using Torvolio.CyGUI.Base.Docking.Panels;
-using Torvolio.CyGUI.Base.HostDialogPBHelper;
-using Torvolio.CyGUI.Infra.HostDialogPBHelper;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Geo2D.Section;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.Brep;
-using Torvolio.CyMath.Geo3D.Csg;
-using Torvolio.CyMath.Geo3D.Tess;
-using Torvolio.CyMath.Geo3D.Volume;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Collections;
-using Torvolio.PrilaZo.RtfText;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Arrow;
-using Torvolio.CyVisu.Infra;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors
 {

@@ -3,14 +3,10 @@ using System.Runtime.Serialization;
 using System.Windows.Forms;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Generators;
-using Torvolio.CyCore.Objects;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V2D.Ctrl;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.RoofPanels;
-using Torvolio.CaltaRa.Elements.RoofPanels.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;

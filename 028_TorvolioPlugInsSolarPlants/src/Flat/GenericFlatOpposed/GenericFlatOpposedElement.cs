@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Exceptions;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
@@ -12,12 +10,10 @@ using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
 using Torvolio.PlugIns.SolarPlants.Flat.FlatBase;
 using Torvolio.PlugIns.SolarPlants.Flat.Flex;
-using Torvolio.PlugIns.SolarPlants.Flat.Grap;
 using Torvolio.PlugIns.SolarPlants.Flat.Internals;
 using Torvolio.PlugIns.SolarPlants.Resources;
 using Torvolio.CySolid;
 using Torvolio.CySolid.Collections;
-using Torvolio.CySolid.Description;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 

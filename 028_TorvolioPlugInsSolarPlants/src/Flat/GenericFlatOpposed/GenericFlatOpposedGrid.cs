@@ -1,43 +1,18 @@
 using System;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Commands;
-using Torvolio.CyCore.Database;
-using Torvolio.CyCore.Exceptions;
-using Torvolio.CyCore.Params;
-using Torvolio.CyCore.Params.RL;
-using Torvolio.CyCore.Utils;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Base.Interfaces;
-using Torvolio.CyGUI.Base.Providers;
-using Torvolio.CyGUI.Dialog.DataBase;
-using Torvolio.CyGUI.Dialog.Supporter;
-using Torvolio.CyGUI.EnDis;
-using Torvolio.CyGUI.EnDis.InPlace;
-using Torvolio.CyGUI.EnDis.Pan;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Logger;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
-using Torvolio.MelvaTix;
-using Torvolio.MelvaTix.Base;
-using Torvolio.MelvaTix.Collections;
-using Torvolio.MelvaTix.Visu;
-using Torvolio.CyPlugIn.Interfaces;
 using Torvolio.PlugIns.SolarPlants.Flat.FlatBase;
 using Torvolio.PlugIns.SolarPlants.Flat.Flex;
-using Torvolio.PlugIns.SolarPlants.Flat.Grap;
 using Torvolio.PlugIns.SolarPlants.Flat.Internals;
-using Torvolio.PlugIns.SolarPlants.Flat.Main;
 using Torvolio.PlugIns.SolarPlants.Resources;
-using Torvolio.CaltaRa.Validation;
-using Torvolio.MelvaTix.Exceptions;
-using Torvolio.PlugIns.SolarPlants.Flat.Messages;
 
 // Helper: Grid= Segment.
 

@@ -1,4 +1,3 @@
-using Torvolio.Add.Properties.DG;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
@@ -11,7 +10,6 @@ using System.Linq;
 using Torvolio.PlugIns.SolarPlants.Flat.FlatBase;
 using Torvolio.PlugIns.SolarPlants.PartsList;
 using Torvolio.PlugIns.SolarPlants.Resources;
-using Torvolio.PlugIns.SolarPlants.Roof;
 using System.IO;
 using Torvolio.PlugIns.SolarPlants.Plants;
 using Torvolio.CaltaRa.Elements.RoofPanels;

@@ -4,8 +4,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Collections;
-using Torvolio.CyGUI.Extra;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
@@ -19,8 +17,6 @@ using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
 using Torvolio.PlugIns.SolarPlants.Flat.Flex;
 using Torvolio.PlugIns.SolarPlants.Flat.Internals;
-using Torvolio.PlugIns.SolarPlants.Library;
-using Torvolio.PlugIns.SolarPlants.Public;
 using Torvolio.PlugIns.SolarPlants.Resources;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard

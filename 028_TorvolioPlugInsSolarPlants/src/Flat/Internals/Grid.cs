@@ -2,9 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
 
-using Torvolio.CyCore.Windows.Collections;
 using Torvolio.CyMath;
-using Torvolio.CyMath.PathFinding;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;

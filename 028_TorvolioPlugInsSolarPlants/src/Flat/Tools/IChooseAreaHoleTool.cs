@@ -7,13 +7,11 @@ using Torvolio.CyCore.Cursors;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI;
-using Torvolio.CaltaRa.Loads;
 using Torvolio.CyVisu;
 using Torvolio.CySolid;
 using Torvolio.PlugIns.SolarPlants.Flat.Cursors;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.PlugIns.SolarPlants.PartsList;
-using Torvolio.CyGUI.PolyArea;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 {

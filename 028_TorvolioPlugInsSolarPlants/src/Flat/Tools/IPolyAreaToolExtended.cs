@@ -2,18 +2,14 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.TWPView;
-using Torvolio.CyCore.Commands;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyMath.Collections;
 using Torvolio.PrilaZo;
 using Torvolio.PlugIns.SolarPlants.Flat.Tools;
 using Torvolio.CyGUI;
-using Torvolio.CaltaRa.Loads;
 using Torvolio.CyVisu;
 using Torvolio.CySolid;
 using Torvolio.PlugIns.SolarPlants.Flat.Cursors;
-using Torvolio.CyGUI.PolyArea;
 using Torvolio.PlugIns.SolarPlants.PartsList;
 using Torvolio.PlugIns.SolarPlants.Plants;
 

@@ -1,21 +1,16 @@
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Undo;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.RoofPanels;
-using Torvolio.CaltaRa.Loads;
 using Torvolio.CyMath.Collections;
 using Torvolio.PlugIns.SolarPlants.Flat.Internals;
-using Torvolio.CaltaRa.Conversion;
 using Torvolio.PlugIns.SolarPlants.Flat.Cursors;
 using Torvolio.PlugIns.SolarPlants.Plants;
-using Torvolio.CyCore.Snapping;
 using Torvolio.CyCore.Settings;
-using Torvolio.CyGUI.Geo3d.Landscape;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 {

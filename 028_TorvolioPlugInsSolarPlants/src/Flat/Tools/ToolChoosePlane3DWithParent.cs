@@ -4,14 +4,10 @@ using System.Text;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Snap;
 using Torvolio.CyCore.Tools;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Tools;
-using Torvolio.CaltaRa.Tools.Trap;
-using Torvolio.CaltaRa.Tools.ElementEditTool;
 
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;

@@ -3,14 +3,12 @@ using System.Collections.Generic;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CaltaRa.Tools;
 using Torvolio.CyMath;
 
 using Torvolio.PlugIns.SolarPlants.Resources;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed;
 using Torvolio.PlugIns.SolarPlants.Flat.Flex;
-using Torvolio.CyCore.CommandLine;
 using System.Windows.Forms;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyCore.Collections;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using Torvolio.CaltaRa;
 using Torvolio.PlugIns.QuantitySurvey.BaseInformation;
-using Torvolio.CyPlugIn.Types;
 
 namespace Torvolio.PlugIns.QuantitySurvey.QuantityElements
 {

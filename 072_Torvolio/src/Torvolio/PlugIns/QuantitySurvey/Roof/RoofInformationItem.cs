@@ -14,7 +14,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.CyRoof;
 using Torvolio.PlugIns.QuantitySurvey;
 using Torvolio.PlugIns.QuantitySurvey.Roof;
