@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using CyUtil = Torvolio.PrilaZo;
 using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.CyCore.Export;

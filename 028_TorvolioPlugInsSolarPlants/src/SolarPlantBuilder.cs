@@ -7,7 +7,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.PlugIns.SolarPlants;
 using Torvolio.PlugIns.SolarPlants.Flat;
@@ -20,7 +19,7 @@ namespace Torvolio.PlugIns.SolarPlants
     {
         #region ISolarPlantBuilder Members
         
-        public void BuildRoofPlant(Document doc, Roof.RoofCrease roofCrease, int x, int y, int numberOfModulesToRemove)
+        public void BuildRoofPlant(Document doc, Torvolio.CaltaRa.Elements.Roof.RoofCrease roofCrease, int x, int y, int numberOfModulesToRemove)
         {
             // The shared property list for solar plants is filled with defaults on first use, so
             // the typed lookups below find their entries.

@@ -109,15 +109,15 @@ namespace Torvolio.Plugins.Terrain
 			// This flag guards against re-entry when setting control values raises change events
 			// that call back into this method.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.Unchanged;
+				return UpdateDialogDataResult.NoOperation;
 
 			updatingDialogData = true;
 			if (estateProps == null)
 			{
 				// The flag is cleared before this early return so that later updates are not all
-				// reported as Unchanged.
+				// reported as NoOperation.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.Invalid;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
 			UpdateDialogDataResult result;
@@ -127,7 +127,7 @@ namespace Torvolio.Plugins.Terrain
 			{
 				#region Update controls from data
 				textBoxName.Text	= estateProps.ObjectName;
-				result			= UpdateDialogDataResult.Default;
+				result			= UpdateDialogDataResult.DialogUpdated;
 				numericEditorSegmentLength.Value		= estateProps.SegmentLength;
 				#endregion
 			} 
@@ -136,7 +136,7 @@ namespace Torvolio.Plugins.Terrain
 				#region Update data from controls
 				estateProps.ObjectName	= textBoxName.Text;
 				estateProps.SegmentLength = numericEditorSegmentLength.Value;
-				result			= UpdateDialogDataResult.SubObjectChanged;
+				result			= UpdateDialogDataResult.DataValidated;
 				#endregion
 			}
 

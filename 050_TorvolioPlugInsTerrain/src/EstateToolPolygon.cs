@@ -73,7 +73,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				ConstructEstate();
-				return Result.OK;
+				return Result.GoOn;
 			}
 			return res;
 		}
@@ -81,10 +81,10 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown (sender, e, viewMap);
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				ConstructEstate();
-				return Result.OK;
+				return Result.GoOn;
 			}
 			return result;
 		}
@@ -92,10 +92,10 @@ namespace Torvolio.Plugins.Terrain
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result result = base.TransferPoint (point);
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				ConstructEstate();
-				return Result.OK;
+				return Result.GoOn;
 			}
 			return result;
 		}

@@ -67,10 +67,10 @@ namespace Torvolio.Plugins.Terrain
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result result = base.TransferPoint (point);
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				ConstructRectEstate();
-				return Result.OK;
+				return Result.GoOn;
 			}
 			return result;
 		}
@@ -121,7 +121,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				ConstructRectEstate();
-				return Result.Completed;
+				return Result.Done;
 			}
 			return res;
 		}

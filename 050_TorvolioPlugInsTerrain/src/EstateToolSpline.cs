@@ -119,7 +119,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				ConstructSplineEstate();
-				return Result.Completed;
+				return Result.Done;
 			}
 			return res;
 		}
@@ -127,7 +127,7 @@ namespace Torvolio.Plugins.Terrain
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result result = base.TransferPoint (point);
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				ConstructSplineEstate();
 			}
@@ -137,10 +137,10 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown (sender, e, viewMap);
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				ConstructSplineEstate();
-				return Result.OK;
+				return Result.GoOn;
 			}
 			return result;
 		}

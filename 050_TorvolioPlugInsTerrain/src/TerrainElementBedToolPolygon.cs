@@ -105,7 +105,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				CreateBed();
-				return Result.Finished;
+				return Result.Done;
 			}
 			return retVal;
 		}
@@ -119,7 +119,7 @@ namespace Torvolio.Plugins.Terrain
 		{
 			// A bed is created when this point completes the closed polygon.
 			var result = base.TransferPoint(point);
-			if (result == Result.Finished)
+			if (result == Result.Done)
 			{
 				CreateBed();
 			}
@@ -136,12 +136,12 @@ namespace Torvolio.Plugins.Terrain
 		public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			var result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Result.Finished)
+			if (result == Result.Done)
 			{
 				// The bed is created here, and the finished state is reported to the caller as
 				// NoAction.
 				CreateBed();
-				return Result.NoAction;
+				return Result.GoOn;
 			}
 			else
 			{

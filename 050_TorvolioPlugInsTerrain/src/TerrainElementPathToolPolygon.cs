@@ -107,7 +107,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
             {
                 InsertPoly();
-				return Tool.Result.Succeeded;
+				return Tool.Result.Done;
             }
 
 			return result;
@@ -118,7 +118,7 @@ namespace Torvolio.Plugins.Terrain
 		{
 			Tool.Result result = base.TransferPoint(point);
 
-			if (result == Tool.Result.Succeeded)
+			if (result == Tool.Result.Done)
 				InsertPoly();
 
 			return result;
@@ -128,11 +128,11 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result OnKeyDown(object sender, SysForm.KeyEventArgs e, CyCore.IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Tool.Result.Succeeded)
+			if (result == Tool.Result.Done)
 			{
 				InsertPoly();
 				// After an insert triggered by a key, Failed is returned rather than Succeeded.
-				return Tool.Result.Failed;
+				return Tool.Result.GoOn;
 			}
 
 			return result;

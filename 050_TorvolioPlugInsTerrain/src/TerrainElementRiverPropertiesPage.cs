@@ -308,7 +308,7 @@ namespace Torvolio.Plugins.Terrain
             // Guards against re-entry, since setting a control value here can raise change events
             // that call back into this method.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoChange;
+                return UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
@@ -316,9 +316,9 @@ namespace Torvolio.Plugins.Terrain
             if (page == null)
             {
                 // The flag must be cleared on every exit, otherwise all later updates would return
-                // NoChange.
+                // NoOperation.
                 updatingDialogData = false;
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             UpdateDialogDataResult result;
@@ -329,7 +329,7 @@ namespace Torvolio.Plugins.Terrain
                 numHeight.Value = page.Height;
                 numHeightBelowGround.Value = page.HeightBelowGround;
                 txtName.Text = page.ObjectName;
-                result = UpdateDialogDataResult.UpdatedDialog;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -338,7 +338,7 @@ namespace Torvolio.Plugins.Terrain
                 page.Height = (double)numHeight.Value;
                 page.HeightBelowGround = (double)numHeightBelowGround.Value;
                 page.ObjectName = txtName.Text;
-                result = UpdateDialogDataResult.UpdatedData;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             updatingDialogData = false;

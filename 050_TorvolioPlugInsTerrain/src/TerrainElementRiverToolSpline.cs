@@ -104,7 +104,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 CreateRiverFromPoly();
-                return Result.Finish;
+                return Result.Done;
             }
 
             return result;
@@ -114,7 +114,7 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.TransferPoint(point);
 
-            if (result == Result.Finish)
+            if (result == Result.Done)
             {
                 CreateRiverFromPoly();
             }
@@ -126,12 +126,12 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.OnKeyDown(sender, e, viewMap);
 
-            if (result == Result.Finish)
+            if (result == Result.Done)
             {
                 CreateRiverFromPoly();
                 // The key that ended the path is consumed after the river is created, so it goes
                 // no further.
-                return Result.ConsumeEvent;
+                return Result.GoOn;
             }
 
             return result;

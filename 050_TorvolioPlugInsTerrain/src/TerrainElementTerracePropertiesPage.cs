@@ -91,20 +91,20 @@ namespace Torvolio.Plugins.Terrain
         {
             // Only update, if not already done.
             if (updatingDialogData == true)
-                return Torvolio.CyGUI.Base.UpdateDialogDataResult.Continue;
+                return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
             var terraceProps = Data as Torvolio.CaltaRa.Elements.Terrain.TerrainElementTerraceProperties;
             if (terraceProps == null)
             {
-                // Clear the flag before leaving, or every later update would return Continue
+                // Clear the flag before leaving, or every later update would return NoOperation
                 // without doing anything.
                 updatingDialogData = false;
-                return Torvolio.CyGUI.Base.UpdateDialogDataResult.Error;
+                return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid;
             }
 
-            var result = Torvolio.CyGUI.Base.UpdateDialogDataResult.Continue;
+            var result = Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
             if (updateDialogData == false)
             {
@@ -112,7 +112,7 @@ namespace Torvolio.Plugins.Terrain
                 numHeight.Value = terraceProps.Height;
                 numHeightBelowGround.Value = terraceProps.HeightBelowGround;
                 txtName.Text = terraceProps.ObjectName;
-                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.UpdateControls;
+                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -120,7 +120,7 @@ namespace Torvolio.Plugins.Terrain
                 terraceProps.Height = numHeight.Value;
                 terraceProps.HeightBelowGround = numHeightBelowGround.Value;
                 terraceProps.ObjectName = txtName.Text;
-                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.Update;
+                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
             }
 
             updatingDialogData = false;

@@ -64,7 +64,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 CreateTerraceForPoly();
-                return Result.Finish;
+                return Result.Done;
             }
 
             return result;
@@ -74,7 +74,7 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.TransferPoint(point);
 
-            if (result == Result.Finish)
+            if (result == Result.Done)
             {
                 CreateTerraceForPoly();
             }
@@ -86,11 +86,11 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.OnKeyDown(sender, e, viewMap);
 
-            if (result == Result.Finish)
+            if (result == Result.Done)
             {
                 // The key that closed the outline is consumed after the terrace is created.
                 CreateTerraceForPoly();
-                return Result.ConsumeEvent;
+                return Result.GoOn;
             }
 
             return result;

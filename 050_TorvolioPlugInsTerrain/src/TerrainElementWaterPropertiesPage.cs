@@ -233,19 +233,19 @@ namespace Torvolio.Plugins.Terrain
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             // Setting a control value can raise change events that call back in here; the flag
-            // turns such a nested call into an Error instead of a second copy.
+            // turns such a nested call into a NoOperation instead of a second copy.
             if (base.updatingDialogData)
             {
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.NoOperation;
             }
             base.updatingDialogData = true;
             TerrainElementWaterProperties data = base.Data as TerrainElementWaterProperties;
             if (data == null)
             {
                 // The flag must be cleared on every return, or all later updates would stop with
-                // Error.
+                // NoOperation.
                 base.updatingDialogData = false;
-                return UpdateDialogDataResult.Warning;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             UpdateDialogDataResult result;
             if (updateDialogData)
@@ -253,14 +253,14 @@ namespace Torvolio.Plugins.Terrain
                 data.Height = this.numHeight.Value;
                 data.HeightBelowGround = this.numHeightBelowGround.Value;
                 data.ObjectName = this.txtName.Text;
-                result = UpdateDialogDataResult.Update;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
                 this.numHeight.Value = data.Height;
                 this.numHeightBelowGround.Value = data.HeightBelowGround;
                 this.txtName.Text = data.ObjectName;
-                result = UpdateDialogDataResult.Reload;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             base.updatingDialogData = false;
             return result;

@@ -61,7 +61,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 this.CreateTerrainElementWater();
-                return Result.Handled;
+                return Result.Done;
             }
             return result;
         }
@@ -69,12 +69,12 @@ namespace Torvolio.Plugins.Terrain
         public override Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Result.Handled)
+            if (result == Result.Done)
             {
                 this.CreateTerrainElementWater();
                 // Returns Handling instead of Handled so the tool stays active for the next
                 // polygon.
-                return Result.Handling;
+                return Result.GoOn;
             }
             return result;
         }
@@ -90,7 +90,7 @@ namespace Torvolio.Plugins.Terrain
         protected override Tool.Result TransferPoint(Vector3 point)
         {
             Result result = base.TransferPoint(point);
-            if (result == Result.Handled)
+            if (result == Result.Done)
             {
                 this.CreateTerrainElementWater();
             }

@@ -87,9 +87,9 @@ namespace Torvolio.Plugins.Terrain
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             // Setting numHeight or numSegments below raises ValueChanged, which calls back here;
-            // NotUpdated ends that recursion.
+            // NoOperation ends that recursion.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NotUpdated;
+                return UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
@@ -97,7 +97,7 @@ namespace Torvolio.Plugins.Terrain
             if (props == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             UpdateDialogDataResult result;
             // false fills controls from props; true reads controls back.
@@ -109,7 +109,7 @@ namespace Torvolio.Plugins.Terrain
                     Vector3 ptold = props.Points[_Cur_Point_Select];
                     numHeight.Value = ptold.z;
                 }
-                result = UpdateDialogDataResult.Updated;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -130,7 +130,7 @@ namespace Torvolio.Plugins.Terrain
                         }
                     }
                 }
-                result = UpdateDialogDataResult.Recomputed;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             ModifyGroupBoxParameters();

@@ -64,7 +64,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 PlaceHill();
-                return Result.Continue;
+                return Result.GoOn;
             }
             return result;
         }
@@ -73,10 +73,10 @@ namespace Torvolio.Plugins.Terrain
         {
             Result result = base.TransferPoint(point);
 
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
                 PlaceHill();
-                return Result.Continue;
+                return Result.GoOn;
             }
             return result;
         }
@@ -85,10 +85,10 @@ namespace Torvolio.Plugins.Terrain
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
 
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
                 PlaceHill();
-                return Result.Continue;
+                return Result.GoOn;
             }
             return result;
         }

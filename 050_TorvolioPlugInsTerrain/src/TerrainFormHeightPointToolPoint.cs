@@ -41,7 +41,7 @@ namespace Torvolio.Plugins.Terrain
         protected override Tool.Result TransferPoint(Vector3 point)
         {
             Tool.Result tool = base.TransferPoint(point);
-            if (tool == Tool.Result.OK)
+            if (tool == Tool.Result.Done)
             {
                 alt.Point.x = point.x;
                 alt.Point.y = point.y;
@@ -79,7 +79,7 @@ namespace Torvolio.Plugins.Terrain
                 alt.Point.x = 0;
                 alt.Point.y = 0;
                 alt.Point.z = terrainHeightPoint.Props.Point.z;
-                tool = Result.Finished;
+                tool = Result.Done;
             }
             return tool;
         }

@@ -48,7 +48,7 @@ namespace Torvolio.Plugins.Terrain
                 // A second corner equal to the first would give a zero-size rectangle, so the pick
                 // is asked for again.
                 if (point.NearEqual(Points[0]))
-                    return Result.Retry;
+                    return Result.GoOn;
             }
             else if (Points.Count == 2)
             {
@@ -64,12 +64,12 @@ namespace Torvolio.Plugins.Terrain
                 // A third point on the center would give a zero direction vector, which cannot be
                 // normalized.
                 if (point.NearEqual(center))
-                    return Result.Retry;
+                    return Result.GoOn;
             }
 
             Result res = base.TransferPoint(point);
 
-            if (res == Result.Success)
+            if (res == Result.Done)
             {
                 double left = Math.Min(Points[0].x, Points[1].x);
                 double top = Math.Min(Points[0].y, Points[1].y);

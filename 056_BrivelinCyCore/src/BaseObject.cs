@@ -610,10 +610,15 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// The dialog works on the object's properties objects (<see cref="Properties"/>): a deep copy
-		/// of them, or a new list of the same objects.
+		/// of them, or a new list of the same objects; an object that fills the dialog data list
+		/// itself (e.g. BViewPoint) works on that.
 		/// </summary>
 		public override IList GetDataFromObject(bool deepCopyDataObjects)
 		{
+			if (this.dataObjects.Count > 0)
+			{
+				return base.GetDataFromObject(deepCopyDataObjects);
+			}
 			if (deepCopyDataObjects)
 			{
 				return this.objectProps.Copy();
@@ -635,8 +640,9 @@ namespace Torvolio.CyCore
 			}
 
 			// The dialog data are the object's properties objects (GetDataFromObject), matched by position.
-			bool result = modifiedDataObjects != null && modifiedDataObjects.Count == this.objectProps.Count;
-			for (int i = 0; result && i < modifiedDataObjects.Count; i++)
+			bool result = this.dataObjects.Count > 0 ? base.ApplyDataToObject(modifiedDataObjects, eventArgs)
+				: modifiedDataObjects != null && modifiedDataObjects.Count == this.objectProps.Count;
+			for (int i = 0; result && this.dataObjects.Count == 0 && i < modifiedDataObjects.Count; i++)
 			{
 				this.objectProps[i].CopyValuesFrom((CyDialogData)modifiedDataObjects[i]);
 			}
@@ -653,8 +659,9 @@ namespace Torvolio.CyCore
 				return false;
 			}
 
-			bool result = modifiedData != null && modifiedData.DataIndex < this.objectProps.Count;
-			if (result)
+			bool result = this.dataObjects.Count > 0 ? base.ApplyDataToObject(modifiedData, eventArgs)
+				: modifiedData != null && modifiedData.DataIndex < this.objectProps.Count;
+			if (result && this.dataObjects.Count == 0)
 				this.objectProps[modifiedData.DataIndex].CopyValuesFrom(modifiedData);
 			this.FireAppliedData(new AppliedDataEventArgs(modifiedData, eventArgs));
 			return result;

@@ -90,6 +90,7 @@ namespace Torvolio.PlugIns.ItemList2D.Tests
             MainWindow.NewDocument();
             var data = new ItemList2DReportData { SearchOptions = ItemList2DSearchOptions.All };
             Assert.Equal("ItemList2D.rtf", data.TemplateFile);
+            data.TemplateFile = Path.GetTempFileName();
             var writer = new ItemList2DReportWriter(data);
 
             Assert.Equal(ExportError.None, writer.Write(ExportMode.Designer));

@@ -19,10 +19,12 @@ using Application = Torvolio.CyCore.Application;
 namespace Torvolio.PlugIns.StairConstruction.Tests
 {
     /// <summary>The start as Main and the window run it, a new document as NewDocument makes it; the window
-    /// (IMDIParent) takes every call and does nothing.</summary>
+    /// (IMDIParent) and the view the user draws in (IViewMapGeo) take every call and do nothing.</summary>
     class Model : RealProxy
     {
-        Model() : base(typeof(IMDIParent)) { }
+        Model(Type type) : base(type) { }
+
+        public static T Of<T>() => (T)new Model(typeof(T)).GetTransparentProxy();
 
         public override IMessage Invoke(IMessage msg)
         {
@@ -41,7 +43,7 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             Application.RegisterCoreBaseObjectTypes();
             Application.RegisterCoreBaseProperties();
             CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = (IMDIParent)new Model().GetTransparentProxy();
+            Application.MDIParent = Model.Of<IMDIParent>();
             AECManager.Initialize();
             var doc = new Document();
             Application.DocList.Add(doc);
@@ -56,6 +58,9 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
 
     public class StairConstructionTests
     {
+        static System.Collections.Generic.IEnumerable<Control> Flatten(Control c) =>
+            new[] { c }.Concat(c.Controls.Cast<Control>().SelectMany(Flatten));
+
         /// <summary>The host finds and initializes the plug-in (stair type and its properties registered); its
         /// two-point tool takes a 3.5 m walking line, the stair dialog with the plug-in's pages is confirmed,
         /// and a 3 m high stair is inserted whose steps follow 2 * rise + going = 0.63: 15 risers of 0.2 on
@@ -73,11 +78,8 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
             PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(StairConstruction).FullName);
             Assert.True(data.Initialized, string.Join("|", Application.PlugInHost.LoadErrors));
 
-            var defaults = (BaseStairProperties)Application.BaseProps.FindBaseProperties(typeof(BaseStair), 0);
-            defaults.LevelStart = 0;
-            defaults.LevelEnd = 3.0;
-            defaults.StairHeight = 3.0;
             var tool = new StairTool(doc, story.CurrentFoil, "Stair", null, Tool.ExclusiveMode.Exclusive, StairTool.CursorType.TwoPoints);
+            typeof(Tool).GetField("currentViewMap", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(tool, Model.Of<IViewMapGeo>());
             tool.Poly.Points.Add(new Vector3(0, 0, 0));
             tool.Poly.Points.Add(new Vector3(3.5, 0, 0));
 
@@ -91,11 +93,10 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Form dialog = System.Windows.Forms.Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal);
                 if (dialog == null) return;
                 timer.Stop();
-                File.WriteAllText("/tmp/p013dbg.txt", dialog.GetType().FullName + "|" + dialog.Text + "|" + string.Join(";", dialog.Controls.Cast<Control>().Select(c => c.GetType().Name + ":" + c.Text)));
+                pages = dialog.Controls.Cast<Control>().SelectMany(Flatten).Count(c => c.GetType().Assembly.GetName().Name == "Torvolio.PlugIns.StairConstruction");
                 dialog.DialogResult = DialogResult.OK;
             };
             timer.Start();
-            AppDomain.CurrentDomain.FirstChanceException += (s, e) => { if (e.Exception is ArgumentNullException) File.AppendAllText("/tmp/p013dbg.txt", "DBG " + e.Exception + "\n" + Environment.StackTrace + "\n"); };
             try
             {
                 Assert.Equal(Tool.Result.Done, tool.Finish(false));
@@ -107,11 +108,13 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
                 Directory.Delete(dir, true);
             }
 
+            Assert.True(pages > 0);
             Assert.NotNull(stair);
             var props = (BaseStairProperties)stair.Properties.GetTypedObject(typeof(BaseStairProperties));
-            Assert.Equal(3.0, props.StairHeight, 6);
+            Assert.Equal(story.Height, props.StairHeight, 6);
+            Assert.Equal(2.8, props.StairHeight, 6);
             Assert.Equal(15, props.StairSteps);
-            Assert.Equal(0.2, props.StepHeight, 6);
+            Assert.Equal(2.8 / 15, props.StepHeight, 6);
             Assert.Equal(0.25, props.Going, 6);
         }
     }

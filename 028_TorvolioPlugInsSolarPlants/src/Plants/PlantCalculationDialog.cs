@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 		/// list.
 		/// </summary>
 		private bool updating;
-		private PdPlants.RoofMountingProfileSystemProperties profileProperties;
+		private RoofMountingProfileSystemProperties profileProperties;
 		private PdPartsList.SolarPlantPartsListProperties partsList;
 		private bool forSolarPlantCalculator;
 
@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 		/// Must be called before any price edit takes effect. Until then profileProperties is null
 		/// and UpdatePrices does nothing.
 		/// </summary>
-		internal void UpdateDialog(CyPlants.BaseSolarPlantProperties baseProperties, PdPlants.RoofMountingProfileSystemProperties profileProperties,
+		internal void UpdateDialog(CyPlants.BaseSolarPlantProperties baseProperties, RoofMountingProfileSystemProperties profileProperties,
 			PdPartsList.SolarPlantPartsListProperties addItems, bool forSolarPlantCalculator)
 		{
 			this.baseProperties = baseProperties;

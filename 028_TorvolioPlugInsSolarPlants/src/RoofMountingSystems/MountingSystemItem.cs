@@ -10,7 +10,7 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PlugIns.SolarPlants.PartsList;
 using Torvolio.CyMath;
 
-namespace Torvolio.PlugIns.SolarPlants.RoofMountingSystems
+namespace Torvolio.PlugIns.SolarPlants.Plants
 {
     [ClassVersionAttribute(2)]
     [Serializable()]

@@ -12,7 +12,7 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Collections;
 using Torvolio.CyVisu;
 
-namespace Torvolio.PlugIns.SolarPlants.RoofMountingSystems
+namespace Torvolio.PlugIns.SolarPlants.Plants
 {
     /// <summary>
     /// The attribute value must match CLASS_VERSION.

@@ -10,7 +10,6 @@ using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.PrilaZo;
 using System.Collections.Generic;
-using Torvolio.ZenlaFen;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;

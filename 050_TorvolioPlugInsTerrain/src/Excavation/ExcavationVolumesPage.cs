@@ -167,19 +167,19 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     }
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
-      if (updatingDialogData) return UpdateDialogDataResult.NoChanges;
+      if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
       
       updatingDialogData = true;
       
       if (!(Data is ExcavationProperties))
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.IllegalData;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
       else
       {
-        UpdateDialogDataResult retVal = (updateDialogData ? UpdateDialogDataResult.Updated :
-                                                            UpdateDialogDataResult.Uptodate);
+        UpdateDialogDataResult retVal = (updateDialogData ? UpdateDialogDataResult.DataValidated :
+                                                            UpdateDialogDataResult.DialogUpdated);
         updatingDialogData = false;
         return retVal;
       }

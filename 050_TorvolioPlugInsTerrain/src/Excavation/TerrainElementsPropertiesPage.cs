@@ -166,7 +166,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     {
       // Prevent from event processing.
       if (updatingDialogData)
-        return UpdateDialogDataResult.UpdateDialogDataCanceled;
+        return UpdateDialogDataResult.NoOperation;
       // Set flag for updating dialog data.
       updatingDialogData = true;
 
@@ -176,7 +176,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       if (!(Data is ExcavationProperties))
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.UpdateDialogDataNotAvailable;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
 
       // 1.: User selected values from page.
@@ -184,13 +184,13 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       //     Retrieve all data from the page and store the values to the property structure.
       if (updateDialogData)
       {
-        result = UpdateDialogDataResult.UpdateDialogDataOK;
+        result = UpdateDialogDataResult.DataValidated;
       }
       else
       {
         // 2.: Set data to page: 
         //     Retrieve from the structure and set all data to the page controls.
-        result = UpdateDialogDataResult.UpdateDialogDataSetPageControls;
+        result = UpdateDialogDataResult.DialogUpdated;
       }
       updatingDialogData = false;
       return result;

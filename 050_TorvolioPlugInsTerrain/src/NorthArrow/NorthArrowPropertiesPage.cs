@@ -88,9 +88,9 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
       // Prevent from event processing.
-      if (updatingDialogData) return UpdateDialogDataResult.UpdateDialogDataCanceled;
+      if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
       // Check if dialog is available.
-      if (northArrowProperties == null) return UpdateDialogDataResult.UpdateDialogDataNotAvailable;
+      if (northArrowProperties == null) return UpdateDialogDataResult.DataTypeInvalid;
       // Set flag for updating dialog data.
       updatingDialogData = true;
       UpdateDialogDataResult result;
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
           // Z scale not yet used.
 
           // Indicate that the dialog controls were updated with respect to the data.
-          result = UpdateDialogDataResult.UpdateDialogDataOK;
+          result = UpdateDialogDataResult.DataValidated;
         }
         else
         {
@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
           numRotation.Value = northArrowProperties.Rotation;
 
           // Indicate that the dialog controls were set with respect to the data.
-          result = UpdateDialogDataResult.UpdateDialogDataSetPageControls;
+          result = UpdateDialogDataResult.DialogUpdated;
         }
       }
       finally

@@ -392,12 +392,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
       this.updatingDialogData = true;
       if (null == this.renderPostProperties)
       {
         this.updatingDialogData = false;
-        return UpdateDialogDataResult.NoData;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
 
       UpdateDialogDataResult result;
@@ -515,7 +515,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedVBarOffsetX.Enabled = notMatrix;
         this.nedVBarOffsetY.Enabled = notMatrix;
         this.chkVFastener.Enabled = notMatrix;
-        result = UpdateDialogDataResult.Loaded;
+        result = UpdateDialogDataResult.DialogUpdated;
       }
       else
       {
@@ -647,7 +647,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         this.tfsTextureTransformSegment.Enabled = true;
 
-        result = UpdateDialogDataResult.Saved;
+        result = UpdateDialogDataResult.DataValidated;
       }
 
       // Enable / Disable stuff

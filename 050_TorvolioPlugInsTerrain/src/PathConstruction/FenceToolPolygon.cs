@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         suppressSnapping = false;
         ToolConstraintStack.Clear();
-        return Result.Finished;
+        return Result.Done;
       }
       // Clear visu cursor
 
@@ -272,12 +272,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             }
 
             // Polygon finished - create fence
-            if (intermediateRes == Result.Finished && Poly.IsValid)
+            if (intermediateRes == Result.Done && Poly.IsValid)
             {
                 // Use this to create new hardcopy once transferred 
                 CreateToolPoly2();
 
-                return Result.Finished;
+                return Result.Done;
             }
 
             // after the first point create the options control
@@ -295,7 +295,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       // One plane entry per transferred point.
       m_planes.Add(referencePlane);
 
-      return Result.InProgress;
+      return Result.GoOn;
 
     }
 
@@ -412,7 +412,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             Result result = base.OnKeyDown(sender, e, viewMap);
 
 
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
 
                 // Insert intermediate points along the last segment
@@ -424,11 +424,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 // Use this to create new hardcopy once transferred 
                 CreateToolPoly2();
 
-                return Torvolio.CyCore.Tools.Tool.Result.Finished;
+                return Torvolio.CyCore.Tools.Tool.Result.Done;
             }
 
             // Cancelled via keyboard
-            if (result == Torvolio.CyCore.Tools.Tool.Result.Failed)
+            if (result == Torvolio.CyCore.Tools.Tool.Result.GoOn)
             {
                 ToolConstraintStack.Clear();
             }

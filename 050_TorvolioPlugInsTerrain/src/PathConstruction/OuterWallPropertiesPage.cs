@@ -147,20 +147,20 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         /// <summary>
         /// Moves values both ways: false loads the controls from iOuterWallProps, true writes the
         /// controls back. Setting editor values here can fire change handlers that call back in;
-        /// the updatingDialogData flag makes those calls return Unchanged. The flag must be cleared
+        /// the updatingDialogData flag makes those calls return NoOperation. The flag must be cleared
         /// on every exit path, or later updates will be ignored.
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.Unchanged;
+                return UpdateDialogDataResult.NoOperation;
             }
             this.updatingDialogData = true;
             if (this.iOuterWallProps == null)
             {
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.Invalid;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             UpdateDialogDataResult unchanged;
             if (!updateDialogData)
@@ -188,7 +188,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 this.topHeightEditor.Value = this.iOuterWallProps.TopPlateHeight;
                 this.topBorderEditor.Value = this.iOuterWallProps.TopPlateOverhang;
                 this.topThicknessEditor.Value = this.iOuterWallProps.TopPlateThickness;
-                unchanged = UpdateDialogDataResult.DataChanged;
+                unchanged = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 this.iOuterWallProps.TopPlateOverhang = this.topBorderEditor.Value;
                 this.iOuterWallProps.TopSurfacePlanar = !this.topPlanarCheckBox.Checked;
                 this.iOuterWallProps.TopPlateThickness = this.topThicknessEditor.Value;
-                unchanged = UpdateDialogDataResult.PropertiesChanged;
+                unchanged = UpdateDialogDataResult.DataValidated;
             }
             // Runs after both directions so the sketch and the enabled state always match the
             // current data and check boxes.

@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 this.Poly.Points.Clear();
                 base.suppressSnapping = false;
                 base.ToolConstraintStack.Clear();
-                return Result.Finished;
+                return Result.Done;
             }
             base.cursor.ClearCursor3D();
             return result;
@@ -144,17 +144,17 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             {
                 this.planes.Clear();
             }
-            if ((result == Result.Finished) && this.Poly.IsValid)
+            if ((result == Result.Done) && this.Poly.IsValid)
             {
                 this.insertWall();
-                return Result.Finished;
+                return Result.Done;
             }
             if ((this.Poly.PointCount > 1) && this.preSetProfile)
             {
                 this.CreateOptionsControl();
             }
             this.planes.Add(base.referencePlane);
-            return Result.FirstPointFinished;
+            return Result.GoOn;
         }
 
         /// <summary>
@@ -276,16 +276,16 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             Result result = base.OnKeyDown(sender, e, viewMap);
             // The last edge is subdivided only for a positive SegmentLength, before the wall is
             // built from the points.
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
                 if (base.SegmentLength > 0.0)
                 {
                     this.subdividePolygon();
                 }
                 this.insertWall();
-                return Result.Finished;
+                return Result.Done;
             }
-            if (result == Result.ReExecute)
+            if (result == Result.Abort)
             {
                 base.ToolConstraintStack.Clear();
             }

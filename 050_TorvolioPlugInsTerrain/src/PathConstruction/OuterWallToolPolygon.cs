@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             if (!aborted)
             {
                 this.insertEstate();
-                return Result.FirstPointFinished;
+                return Result.GoOn;
             }
             return result;
         }
@@ -79,10 +79,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         protected override Result TransferPoint(Vector3 point)
         {
             Result result = base.TransferPoint(point);
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
                 this.insertEstate();
-                return Result.FirstPointFinished;
+                return Result.GoOn;
             }
             return result;
         }
@@ -90,10 +90,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Result.Finished)
+            if (result == Result.Done)
             {
                 this.insertEstate();
-                return Result.FirstPointFinished;
+                return Result.GoOn;
             }
             return result;
         }

@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			{
 				CreateOuterWall();
 
-				return Result.Finished;
+				return Result.Done;
 			}
 
 			return result;
@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		{
 			Result result = base.TransferPoint(point);
 
-			if (result == Result.Finished)
+			if (result == Result.Done)
 				CreateOuterWall();
 
 			return result;
@@ -169,12 +169,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		{
 			Result result = base.OnKeyDown(sender, e, viewMap);
 
-			if (result == Result.Finished)
+			if (result == Result.Done)
 			{
 				CreateOuterWall();
 
 				// Unlike Finish, a polyline ended by a key reports Hold to the caller.
-				return Result.Hold;
+				return Result.GoOn;
 			}
 
 			return result;

@@ -53,7 +53,7 @@ namespace Foundation
             area = foundation.Contour.Area;
 
             foreach (var opening in  foundation.Openings)
-                area -= opening.GetArea(BaseOpening.OpeningContourType.Structural);
+                area -= opening.GetArea(BaseOpening.OpeningContourType.Outside);
 
             volume = area*foundation.FoundationProps.Thickness;
 

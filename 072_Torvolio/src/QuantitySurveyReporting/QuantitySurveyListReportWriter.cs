@@ -18,14 +18,14 @@ namespace QuantitySurveyReporting
             var reportDataFacades = this.Props as QuantitySurveyReportData;
             if (reportDataFacades == null)
             {
-                return ExportError.InvalidProperties;
+                return ExportError.NoData;
             }
 
-            // In one-to-one mode with PrintDoc set, the export file must be resolved first, or the
+            // In export (printer) mode with PrintDoc set, the export file must be resolved first, or the
             // write stops with an error.
-            if (reportDataFacades.PrintDoc && exportMode == ExportMode.OneToOne && !this.GetExportFile())
+            if (reportDataFacades.PrintDoc && exportMode == ExportMode.Printer && !this.GetExportFile())
             {
-                return ExportError.ExportFileNotExisting;
+                return ExportError.UserAborted;
             }
 
             // PrintDoc is cleared before writing, so a repeated write skips the export-file

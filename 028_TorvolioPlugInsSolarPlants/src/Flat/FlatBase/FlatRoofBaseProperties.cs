@@ -15,7 +15,6 @@ using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Serialization;
 
-using CyPlugIn;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat.FlatBase
 {

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Runtime.Serialization;
 
-using CyAEC.DAL;
 
 using Infragistics.Win;
 using Infragistics.Win.UltraWinEditors;

@@ -218,7 +218,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
         /// <summary>
         /// Get profile file for specified mounting type.
         /// </summary>
-        public override string GetProfileFile(Torvolio.PlugIns.SolarPlants.Library.eProfileMountingType type)
+        public override string GetProfileFile(eProfileMountingType type)
         {
             GenericFlatProperties p2 = parentArea.IPlantProperties as GenericFlatProperties;
             if (p2 == null)

@@ -16,7 +16,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
     public enum GridFieldResultFlags
     {
         None = 0,
-        PlaceModule = 1
+        PlaceModule = 1,
+        Assigned = 2
     }
 
     /// <summary>

@@ -820,9 +820,9 @@ namespace Torvolio.PrilaZo
                 case CyConfigCategoryType.PlugIn:
                     return string.Format("PlugIns{0}{1}", CyConfig.DefaultPathSeparator, dataObjectType.Name);
                 default:
-                    // Any other category type uses the object type's full name, so objectType must
-                    // not be null here.
-                    return objectType.FullName; // default case
+                    // Any other category type uses the object type's full name; called with a data
+                    // object only (GetCategoryName(type, dataObject)), its type names the category.
+                    return (objectType ?? dataObjectType).FullName; // default case
             }
         }
 

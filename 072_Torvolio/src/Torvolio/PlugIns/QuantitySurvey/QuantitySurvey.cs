@@ -598,7 +598,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			// confirms.
 			QuantitySurveyListReportWriter repWriter = new QuantitySurveyListReportWriter( reportData, true );
 			if (reportData.ShowDialog() == DialogResult.OK)
-				repWriter.Write( ExportMode.Printformat);
+				repWriter.Write( ExportMode.Printer);
 		}
 
 		private static void ExportFacadesToExcel( List< BuildingFacadesCollectionItem > facadeProperties )
@@ -612,7 +612,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			QuantitySurveyReportWriterFacades repWriter = new QuantitySurveyReportWriterFacades( reportData, true );
 
 			if (reportData.ShowDialog() == DialogResult.OK)
-				repWriter.Write( ExportMode.Printformat);
+				repWriter.Write( ExportMode.Printer);
 		}
 
 		private static void ExportRoofsToExcel(List<RoofInformationItemCollection> roofInformationItemCollectionList)
@@ -624,7 +624,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			};
 			QuantitySurveyReportWriterRoofs repWriter = new QuantitySurveyReportWriterRoofs(data, true);
 			if(data.ShowDialog() == DialogResult.OK)
-				repWriter.Write(ExportMode.Printformat);
+				repWriter.Write(ExportMode.Printer);
 		}
 		#endregion
 
