@@ -655,7 +655,7 @@ namespace Torvolio.PlugIns.SolarPlants
             destination.realRafterDistance = realRafterDistance;
 		}
 
-		internal override PanelOrientation GetEffectiveOrientation()
+		internal override PanelOrientation GetDefaultPanelOrientation()
 		{
 			// A vertical cross rail means portrait panels; every other setting gives landscape.
 			if (crossProfileDirection == MountingDirection.Vertical)
@@ -700,9 +700,9 @@ namespace Torvolio.PlugIns.SolarPlants
 		/// <summary>
 		/// Recalculates the error ids vor the plant.
 		/// </summary>
-		internal override void ReCalculateErrorIDs()
+		internal override void ResetInvalidFlags()
 		{
-			base.ReCalculateErrorIDs();
+			base.ResetInvalidFlags();
 			BaseSolarPlant plant = Parent as BaseSolarPlant;
 			if (plant != null)
 			{

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // the field is never null.
             if (this.m_Filled2DProperties == null)
             {
-                this.m_Filled2DProperties = new Filled2DProperties(typeof(BaseArc), 0, Filled2DType.NoFillLineType);
+                this.m_Filled2DProperties = new Filled2DProperties(typeof(BaseArc), 0, Filled2DType.Pie);
             }
 
 			if(cursor == null)
@@ -73,7 +73,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 			switch(Type)
 			{
-				case ArcType.Arc3P:
+				case ArcType.ThreePointsDiameter:
 				{
 					// The first two points span a diameter: center is their midpoint, so for (0,0)
 					// and (4,0) the radius is 2; the third point gives the arc's end.
@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				}
 					break;
                 
-                case ArcType.ArcCenterStartPoints:
+                case ArcType.ThreePointsRadius:
 				{
 					// Points[0] is the center and Points[1] lies on the arc, so their distance is
 					// the radius.
@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.Graphics2D
 						document.Insert(circle, foil, undoText);
 				}
 					break;
-                case ArcType.Sector:
+                case ArcType.ThreePoints:
 			    {
 				    // The three points are projected into view coordinates so the circumcircle is
 				    // computed in the view's plane.
@@ -130,10 +130,10 @@ namespace Torvolio.PlugIns.Graphics2D
 						double rad = center2D.GetDistanceTo(start2D);
 						double rad2 = center2D.GetDistanceTo(middle2D);
 
-						Vector3 center = viewMan.ViewManCtoWC(center2D);
+						Vector3 center = viewMan.ViewManCtoWC(new Vector3(center2D));
 
-						Vector3 start = viewMan.ViewManCtoWC(start2D);
-						Vector3 middle = viewMan.ViewManCtoWC(middle2D);
+						Vector3 start = viewMan.ViewManCtoWC(new Vector3(start2D));
+						Vector3 middle = viewMan.ViewManCtoWC(new Vector3(middle2D));
 						Arc3 arc;
 						// Section views take the opposite point order from other 2D views for the
 						// same side.
@@ -177,7 +177,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				Points.Clear();
 				Count = 0;
 			}
-			return Result.Success;
+			return Result.Done;
 		}
 
 		public override BasePropertiesCollList Properties

@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             if (this.baseRectRoundedProps == null)
             {
-                return UpdateDialogDataResult.NotFilled;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             this.updatingDialogData = true;
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // four values match anyway.
                 this.numRadiusAllEdges.Value = this.baseRectRoundedProps.ArcSize[0];
 
-                updateResult = UpdateDialogDataResult.FilledUpdateView;
+                updateResult = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // reads the radii from them.
                 this.Redraw();
 
-                updateResult = UpdateDialogDataResult.OK;
+                updateResult = UpdateDialogDataResult.DataValidated;
             }
 
             // Per-corner editing is possible only when rounding is on and the shared radius is

@@ -37,7 +37,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 			// Snapping on objects is limited to the middle and nTile positions.
 			AdjustAtObjectFlags = (Tool.SnapOnObjectFlags)
-				(Tool.SnapOnObjectFlags.Middle | Tool.SnapOnObjectFlags.nTile);
+				(Tool.SnapOnObjectFlags.Edge | Tool.SnapOnObjectFlags.Edge);
 
             m_Filled2DProperties =
                 (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(BaseCircle), 0);
@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.Graphics2D
             if (m_Filled2DProperties == null)
             {
                 // No saved settings for BaseCircle: fall back to NoFillFillType.
-                m_Filled2DProperties = new Filled2DProperties(typeof(BaseCircle), 0, Filled2DType.NoFillFillType);
+                m_Filled2DProperties = new Filled2DProperties(typeof(BaseCircle), 0, Filled2DType.Circle);
             }
 
 			if(cursor == null)
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.Graphics2D
 					{
 						double radius = center.GetDistanceTo(point0);
 
-						Circle3 crcl3d = new Circle3(viewMan.ViewManCtoWC(center),
+						Circle3 crcl3d = new Circle3(viewMan.ViewManCtoWC(new Vector3(center)),
 							radius, viewMan.Transform.ZAxis);
 
 						var newCircle = new BaseCircle(document, viewMan.PrefersViewSpecific, crcl3d,
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				Points.Clear();
 				Count = 0;
 			}
-			return Result.Success;
+			return Result.Done;
 		}
 
 		public override BasePropertiesCollList Properties

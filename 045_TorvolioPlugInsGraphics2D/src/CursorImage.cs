@@ -40,14 +40,14 @@ namespace Torvolio.PlugIns.Graphics2D
 				{
 					switch(t.Type)
 					{
-						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.TwoPoints:
+						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.Corners:
 						{
 							Point start = viewMap.WCtoDC(t.StartPoint);
 							cursor.DrawRectangle(start, screenPoint);
 						}
 						
 							break;
-						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.ThreePoints:
+						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.Rotated:
 						{
 							// With one point placed only the first edge is shown, from the start
 							// point to the cursor.

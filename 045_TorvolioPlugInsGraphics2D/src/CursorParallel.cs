@@ -48,7 +48,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				{
 					// The parallel line is held in view coordinates and is converted to world
 					// coordinates, then to screen points.
-					Line3 parallelLine = viewMan2D.ViewManCtoWC(lineToolParallel.ParallelLine);
+					Line3 parallelLine = viewMan2D.ViewManCtoWC(new Line3(lineToolParallel.ParallelLine));
 					Point p1 = viewMap.WCtoDC(parallelLine.p1);
 					Point p2 = viewMap.WCtoDC(parallelLine.p2);
 					cursor.DrawLine(p1, p2);

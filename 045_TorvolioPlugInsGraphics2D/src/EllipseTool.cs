@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.Graphics2D
             {
                 // No saved settings for BaseEllipse: fall back to NoFillFillAndLineType.
                 m_Filled2DProperties= 
-                    new Filled2DProperties(typeof(BaseEllipse), 0, Filled2DType.NoFillFillAndLineType);            
+                    new Filled2DProperties(typeof(BaseEllipse), 0, Filled2DType.Ellipse);            
             }
 
 			if(cursor == null)
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				Points.Clear();
 				Count = 0;
 			}
-			return Result.Success;
+			return Result.Done;
 		}
 
 		public override BasePropertiesCollList Properties

@@ -137,10 +137,10 @@ namespace Torvolio.PlugIns.Graphics2D {
 			// Writing the editors raises their ValueChanged handlers, which call back here; this
 			// flag makes those nested calls return at once.
 			if( updatingDialogData ) {
-				return UpdateDialogDataResult.UpdatedOk;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			if( data == null ) {
-				return UpdateDialogDataResult.Failed;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -149,13 +149,13 @@ namespace Torvolio.PlugIns.Graphics2D {
 				numWidth.Value = data.Width;
 				numHeight.Value = data.Height;
 				numSegments.Value = data.NumSegments;
-				result = UpdateDialogDataResult.UpdateSuccessfulContinueUpdate;
+				result = UpdateDialogDataResult.DialogUpdated;
 			} else {
 				data.Width = numWidth.Value;
 				data.Height = numHeight.Value;
 				// The cast truncates, so 5.7 is stored as 5.
 				data.NumSegments = ( int ) numSegments.Value;
-				result = UpdateDialogDataResult.UpdateSuccessful;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			updatingDialogData = false;
 
@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 						Rectangle rect1 = new Rectangle( ( int ) rect.Left + 11, ( int ) rect.Top + 11, ( int ) rect.Width - 22, ( int ) rect.Height - 22 );
 						g.FillRectangle( brush, rect1 );
 						break;
-					case Filled2DType.Polygon:
+					case Filled2DType.Poly:
 						int l = ( int ) rect.Left;
 						int t = ( int ) rect.Top;
 						int h = ( int ) rect.Height;
@@ -256,7 +256,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 				case Filled2DType.Rectangle:
 					g.DrawRectangle( pen, rect.Left + 10f, rect.Top + 10f, rect.Width - 20f, rect.Height - 20f );
 					break;
-				case Filled2DType.Polygon:
+				case Filled2DType.Poly:
 					int l = ( int ) rect.Left;
 					int t = ( int ) rect.Top;
 					int h = ( int ) rect.Height;
@@ -429,7 +429,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 			this.numHeight.MaxValue = 10000;
 			this.numHeight.MinValue = 0.001;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			this.numHeight.ValueChanging += new System.EventHandler( this.numHeight_ValueChanged );
 			this.numHeight.ValueChanged += new System.EventHandler( this.numHeight_ValueChanged );
 			// 
@@ -440,7 +440,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 			this.numWidth.MaxValue = 10000;
 			this.numWidth.MinValue = 0.001;
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			this.numWidth.ValueChanged += new System.EventHandler( this.numWidth_ValueChanged );
 			// 
 			// lblWidth

@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.Graphics2D
             tool.SubOrHowTools.Add(howTool);
 
             // Register special Properties-Class with PlugInHost
-            BaseGeoElementProperties pointProperties = new Point2DProperties(typeof(BasePoint), 0);
+            BaseProperties pointProperties = new Point2DProperties(typeof(BasePoint), 0);
             // Registers the point property handler. OnAddingDialogPages later matches on
             // Point2DProperties to add its page.
             plugInHost.RegisterBasePropertiesObject(pointProperties);
@@ -209,13 +209,13 @@ namespace Torvolio.PlugIns.Graphics2D
             tool.SubOrHowTools.Add(howTool);
 
             // Register LineProperties with PlugInHost
-            BaseGeoElementProperties lineProperties = new Line2DProperties(typeof(BaseLine), 0);
+            BaseProperties lineProperties = new Line2DProperties(typeof(BaseLine), 0);
             // Line properties are registered for both BaseLine and BaseLinePath, so both get the
             // line property page.
             plugInHost.RegisterBasePropertiesObject(lineProperties);
 
             // Register LineProperties with PlugInHost
-            BaseGeoElementProperties lineProperties2 = new Line2DProperties(typeof(BaseLinePath), 0);
+            BaseProperties lineProperties2 = new Line2DProperties(typeof(BaseLinePath), 0);
             // The second registration covers line paths made by the LineHow3 tool.
             plugInHost.RegisterBasePropertiesObject(lineProperties2);
 
@@ -245,7 +245,7 @@ namespace Torvolio.PlugIns.Graphics2D
             tool.SubOrHowTools.Add(howAngledArrowTool);
 
             // Register BaseArrowProperties with PlugInHost
-            BaseGeoElementProperties baseArrowProperties = new BaseArrowProperties(typeof(BaseArrow), 0);
+            BaseProperties baseArrowProperties = new BaseArrowProperties(typeof(BaseArrow), 0);
             // BaseArrowProperties is registered for BaseArrow. Its page is chosen by the arrow
             // branch in OnAddingDialogPages.
             plugInHost.RegisterBasePropertiesObject(baseArrowProperties);
@@ -299,9 +299,9 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.CENTERED with PlugInHost
-            BaseGeoElementProperties circleProperties = new Filled2DProperties(
-                typeof (BaseCircle), 0, Filled2DType.CENTERED);
+            // Register Filled2DType.Circle with PlugInHost
+            BaseProperties circleProperties = new Filled2DProperties(
+                typeof (BaseCircle), 0, Filled2DType.Circle);
             plugInHost.RegisterBasePropertiesObject(circleProperties);
             #endregion
 
@@ -342,9 +342,9 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.QUADRANGLE with PlugInHost
-            BaseGeoElementProperties rectProperties = new Filled2DProperties(
-                typeof(BaseRect), 0, Filled2DType.QUADRANGLE);
+            // Register Filled2DType.Rectangle with PlugInHost
+            BaseProperties rectProperties = new Filled2DProperties(
+                typeof(BaseRect), 0, Filled2DType.Rectangle);
             // BaseRect gets two property objects, one for fill and one for rounding, so the dialog
             // shows both pages.
             plugInHost.RegisterBasePropertiesObject(rectProperties);
@@ -406,8 +406,8 @@ namespace Torvolio.PlugIns.Graphics2D
             // clicks.
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.OVAL with PlugInHost
-            BaseGeoElementProperties ovalProperties = new Filled2DProperties(typeof(BaseEllipse), 0, Filled2DType.OVAL);
+            // Register Filled2DType.Ellipse with PlugInHost
+            BaseProperties ovalProperties = new Filled2DProperties(typeof(BaseEllipse), 0, Filled2DType.Ellipse);
             plugInHost.RegisterBasePropertiesObject(ovalProperties);
             #endregion
 
@@ -459,8 +459,8 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.ARC with PlugInHost
-            BaseGeoElementProperties arcProperties = new Filled2DProperties(typeof(BaseArc), 0, Filled2DType.ARC);
+            // Register Filled2DType.Pie with PlugInHost
+            BaseProperties arcProperties = new Filled2DProperties(typeof(BaseArc), 0, Filled2DType.Pie);
             plugInHost.RegisterBasePropertiesObject(arcProperties);
             #endregion
 
@@ -512,8 +512,8 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.INNER with PlugInHost
-            BaseGeoElementProperties polyProperties = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.INNER);
+            // Register Filled2DType.Poly with PlugInHost
+            BaseProperties polyProperties = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Poly);
             plugInHost.RegisterBasePropertiesObject(polyProperties);
             #endregion
 
@@ -555,8 +555,8 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.TRIANGLEISOSCELES with PlugInHost
-            BaseGeoElementProperties triangiulProperties = new Filled2DProperties(typeof(BaseTriangle), 0, Filled2DType.TRIANGLEISOSCELES);
+            // Register Filled2DType.Triangle with PlugInHost
+            BaseProperties triangiulProperties = new Filled2DProperties(typeof(BaseTriangle), 0, Filled2DType.Triangle);
             // Triangles use the TRIANGLEISOSCELES fill type in their properties.
             plugInHost.RegisterBasePropertiesObject(triangiulProperties);
             #endregion
@@ -598,14 +598,14 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.QUADRANGLE with PlugInHost
-            BaseGeoElementProperties imageProperties = new Image2DProperties(typeof(BaseImage), 0, Filled2DType.QUADRANGLE);
+            // Register Filled2DType.Rectangle with PlugInHost
+            BaseProperties imageProperties = new Image2DProperties(typeof(BaseImage), 0, Filled2DType.Rectangle);
             plugInHost.RegisterBasePropertiesObject(imageProperties);
             #endregion
 
             // The drawing category goes into the WorkPlane tab. This call must come after every
             // tool has been added to categoryAndTools.
-            plugInHost.CategoryAddTools(categoryAndTools, ApplicationRibbonTabs.WorkPlane,
+            plugInHost.CategoryAddTools(categoryAndTools, ApplicationRibbonTabs.Layout,
                 LayoutRibbonGroups.Graphic.ToString());
             #endregion
 
@@ -779,7 +779,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             Tool tool = new LinePathTool(activeView.Document, activeView.ActiveFoil,
                 ResourceHelper.GetString("strLinePath"),
-                 ToolPolygon.PolyType.Opened);
+                 ToolPolygon.PolyType.Open);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -797,7 +797,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // This takes the document and foil from Application rather than from activeView,
             // unlike the other shape handlers.
             var tool = new ToolArrowAngled(Application.ActiveDocument, Application.ActiveFoil,
-                ResourceHelper.GetString("ArrowAngled"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3);
+                ResourceHelper.GetString("ArrowAngled"), null, Tool.ExclusiveMode.Exclusive, 3);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -812,7 +812,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             var tool = new ToolArrow(Application.ActiveDocument, Application.ActiveFoil,
-                ResourceHelper.GetString("Arrow"), null, Tool.ExclusiveMode.IGNORE_OTHERS);
+                ResourceHelper.GetString("Arrow"), null, Tool.ExclusiveMode.Exclusive);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -823,8 +823,8 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Circle by centre takes 2 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolCircle.CircleType.CENTER, false);
+                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.Exclusive, 2,
+                ToolCircle.CircleType.CenterRadius, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -835,8 +835,8 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Circle by diameter takes 2 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolCircle.CircleType.DIAMETER, false);
+                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.Exclusive, 2,
+                ToolCircle.CircleType.CenterDiameter, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -847,8 +847,8 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Circle through three points takes 3 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolCircle.CircleType.THREEPNT, false);
+                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.Exclusive, 3,
+                ToolCircle.CircleType.ThreePointsToCircle, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -859,7 +859,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // A rectangle from its middle takes 2 points.
             Tool tool = new RectTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strRect"), 2, ToolRectangle.RectType.MIDDLE);
+                        ResourceHelper.GetString("strRect"), 2, ToolRectangle.RectType.Corners);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -870,7 +870,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // A rectangle from two corners is created with 3 points.
             Tool tool = new RectTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strRect"), 3, ToolRectangle.RectType.LOWERRIGHTUPPERLEFT);
+                        ResourceHelper.GetString("strRect"), 3, ToolRectangle.RectType.Rotated);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -881,8 +881,8 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Ellipse by centre takes 2 points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
-                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolEllipse.EllipseType.CENTER, false);
+                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.Exclusive, 2,
+                ToolEllipse.EllipseType.CenterPosition, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -894,8 +894,8 @@ namespace Torvolio.PlugIns.Graphics2D
             // This handler is wired to the "three points" entry and uses Diameter2PntsTool with 3
             // points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
-                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolEllipse.EllipseType.Diameter2PntsTool, false);
+                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.Exclusive, 3,
+                ToolEllipse.EllipseType.CenterScaleAngle, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -906,8 +906,8 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Ellipse by diameter takes 2 points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
-                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
-                ToolEllipse.EllipseType.DIAMETER, false);
+                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.Exclusive, 2,
+                ToolEllipse.EllipseType.CornerToCorner, false);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -918,8 +918,8 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // All three arc tools take 3 points.
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolArc.ArcType.OUTER_AND_ONE);
+                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.Exclusive, 3,
+                ToolArc.ArcType.ThreePoints);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -929,8 +929,8 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolArc.ArcType.START_START_RADIUS);
+                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.Exclusive, 3,
+                ToolArc.ArcType.ThreePointsRadius);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -940,8 +940,8 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
-                ToolArc.ArcType.START_END_ANGLE);
+                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.Exclusive, 3,
+                ToolArc.ArcType.ThreePointsDiameter);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -962,7 +962,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             Tool tool = new PolyTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strPoly"), ToolPolygon.PolyType.Opened);
+                        ResourceHelper.GetString("strPoly"), ToolPolygon.PolyType.Open);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -1005,7 +1005,7 @@ namespace Torvolio.PlugIns.Graphics2D
             activeView.Document.ToolStack.AbortAllTools();
 
             ImageTool tool = new(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strImage"), 2, ToolRectangle.RectType.MIDDLE);
+                        ResourceHelper.GetString("strImage"), 2, ToolRectangle.RectType.Corners);
             if (tool.GetFileName())
                 activeView.Document.ToolStack.Push(tool);
         }
@@ -1020,7 +1020,7 @@ namespace Torvolio.PlugIns.Graphics2D
             activeView.Document.ToolStack.AbortAllTools();
 
             ImageTool tool = new(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strImage"), 3, ToolRectangle.RectType.LOWERRIGHTUPPERLEFT);
+                        ResourceHelper.GetString("strImage"), 3, ToolRectangle.RectType.Rotated);
             if (tool.GetFileName())
                 activeView.Document.ToolStack.Push(tool);
         }
@@ -1233,7 +1233,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // true, so it is applied at once here and then popped with ABORT. Only the chooser
                 // path leaves the tool waiting on the stack for user input.
                 tool.AddToContour();
-                activeView.Document.ToolStack.Pop(Tool.Result.ABORT);
+                activeView.Document.ToolStack.Pop(Tool.Result.Abort);
             }
         }
 

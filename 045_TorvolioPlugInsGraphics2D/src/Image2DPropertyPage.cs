@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			// change events, and the radio handlers return early while this flag is set.
 			if(this.updatingDialogData == true)
 			{
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			Image2DProperties image2DProps = this.Data as Image2DProperties;
 			// Returning Error here happens before the flag is set, so later calls still run
@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			if(image2DProps == null)
 			{
 				// no properties!
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				this.optKeepWidth.Checked = image2DProps.KeepWidth;
 				this.optKeepHeight.Checked = !image2DProps.KeepWidth;
 
-				result = UpdateDialogDataResult.DoData;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				image2DProps.Height = this.numHeight.Value;
 				image2DProps.KeepAspectRatio = this.chkKeepAspectRatio.Checked;
 				image2DProps.KeepWidth = this.optKeepWidth.Checked;
-				result = UpdateDialogDataResult.PageRestart;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			// udjust witdh / height if we keep the aspect ratio
 			if(ResizeImageProps(image2DProps) == true)

@@ -144,11 +144,11 @@ public class Line2DPropertyPage : CyUserDialogPage
 		// this method.
 		if (updatingDialogData)
 		{
-			return UpdateDialogDataResult.None;
+			return UpdateDialogDataResult.NoOperation;
 		}
 		if (!(base.Data is Line2DProperties line2DProperties))
 		{
-			return UpdateDialogDataResult.Error;
+			return UpdateDialogDataResult.DataTypeInvalid;
 		}
 		updatingDialogData = true;
 		UpdateDialogDataResult result;
@@ -171,7 +171,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 			chkArrowAtEnd.Checked = line2DProperties.ArrowType == LineArrowType.ArrowAtBoth || line2DProperties.ArrowType == LineArrowType.ArrowAtEnd;
 			chkArrowAtStart.Checked = line2DProperties.ArrowType == LineArrowType.ArrowAtBoth || line2DProperties.ArrowType == LineArrowType.ArrowAtStart;
 			chkArrowAtAllStartPoints.Checked = line2DProperties.ArrowAtAllLines;
-			result = UpdateDialogDataResult.ValuesValidated;
+			result = UpdateDialogDataResult.DialogUpdated;
 		}
 		else
 		{
@@ -227,7 +227,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 			{
 				line2DProperties.ArrowType = LineArrowType.NoArrow;
 			}
-			result = UpdateDialogDataResult.DataChanged;
+			result = UpdateDialogDataResult.DataValidated;
 		}
 		// These states are refreshed in both directions, so loading and saving leave the controls
 		// consistent.
@@ -247,19 +247,19 @@ public class Line2DPropertyPage : CyUserDialogPage
 
 	private void cboPenWidth_PenWidthChanged(object sender, PenWidthChangedEventArgs e)
 	{
-		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.ValueChanged, e));
+		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
 	}
 
 	private void dialogPageControl_ValueChanged(object sender, EventArgs e)
 	{
-		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.ValueChanged, e));
+		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
 	}
 
 	private void Command_ValueChanged(object sender, EventArgs e)
 	{
 		if (!updatingDialogData)
 		{
-			OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.ValueChanged, e));
+			OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
 		}
 	}
 
@@ -480,7 +480,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numLength.BackColor = System.Drawing.Color.Transparent;
 		resources.ApplyResources(numLength, "numLength");
 		numLength.Name = "numLength";
-		numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
+		numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 		resources.ApplyResources(lblLength, "lblLength");
 		lblLength.Name = "lblLength";
 		grpLineProps.Controls.Add(lblLineNameValue);
@@ -561,13 +561,13 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numSymbolHeight.MaxValue = 10000.0;
 		numSymbolHeight.MinValue = 0.001;
 		numSymbolHeight.Name = "numSymbolHeight";
-		numSymbolHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
+		numSymbolHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 		numSymbolWidth.BackColor = System.Drawing.Color.Transparent;
 		resources.ApplyResources(numSymbolWidth, "numSymbolWidth");
 		numSymbolWidth.MaxValue = 10000.0;
 		numSymbolWidth.MinValue = 0.001;
 		numSymbolWidth.Name = "numSymbolWidth";
-		numSymbolWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
+		numSymbolWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 		resources.ApplyResources(label2, "label2");
 		label2.Name = "label2";
 		view2DControl.AllowZoom = false;
@@ -577,7 +577,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		view2DControl.HideLineWidth = false;
 		resources.ApplyResources(view2DControl, "view2DControl");
 		view2DControl.Name = "view2DControl";
-		pickSymbol.FileType = CyFileType.BinaryFile;
+		pickSymbol.FileType = CyFileType.Symbol;
 		resources.ApplyResources(pickSymbol, "pickSymbol");
 		pickSymbol.Name = "pickSymbol";
 		pickSymbol.Path = "\\*";
@@ -622,7 +622,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numArrowWidth.MaxValue = 10000.0;
 		numArrowWidth.MinValue = 0.001;
 		numArrowWidth.Name = "numArrowWidth";
-		numArrowWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
+		numArrowWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 		numArrowWidth.ValueChanged += new System.EventHandler(ArrowControl_ValueChanged);
 		resources.ApplyResources(chkArrowAtStart, "chkArrowAtStart");
 		chkArrowAtStart.Name = "chkArrowAtStart";
@@ -633,7 +633,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numArrowHeight.MaxValue = 10000.0;
 		numArrowHeight.MinValue = 0.001;
 		numArrowHeight.Name = "numArrowHeight";
-		numArrowHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
+		numArrowHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 		numArrowHeight.ValueChanged += new System.EventHandler(ArrowControl_ValueChanged);
 		resources.ApplyResources(lblArrowHeight, "lblArrowHeight");
 		lblArrowHeight.Name = "lblArrowHeight";

@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.Graphics2D
         /// <param name="undoText">The localized undo text of this command.</param>
         /// <param name="polyType">The type of the polygon tool.</param>
         public LinePathTool(Document doc, BFoil foil, string undoText, PolyType polyType)
-            : base(doc, foil, undoText, null, ExclusiveMode.None, polyType)
+            : base(doc, foil, undoText, null, ExclusiveMode.Nestable, polyType)
         {
             // redefine some values
             this.restrictToWorkingPlane = false;
@@ -74,14 +74,14 @@ namespace Torvolio.PlugIns.Graphics2D
             Tool.Result result = base.OnKeyDown(sender, e, viewMap);
             // Success from the base means the path is complete. It is created here and None is
             // returned in place of Success.
-            if (result == Tool.Result.Success)
+            if (result == Tool.Result.Done)
             {
                 // Create Object
                 CreateLinePath();
                 // Points are cleared only after CreateLinePath has read them, so the next path
                 // starts empty.
                 this.Poly.Points.Clear();
-                return Tool.Result.None;
+                return Tool.Result.GoOn;
             }
             return result;
         }
@@ -93,12 +93,12 @@ namespace Torvolio.PlugIns.Graphics2D
         public override Tool.Result Finish(bool aborted)
         {
             Tool.Result result = base.Finish(aborted);
-            if (result == Tool.Result.Success)
+            if (result == Tool.Result.Done)
             {
                 // Create Object
                 CreateLinePath();
                 this.Poly.Points.Clear();
-                result = Tool.Result.None;
+                result = Tool.Result.GoOn;
             }
             return result;
         }
@@ -111,12 +111,12 @@ namespace Torvolio.PlugIns.Graphics2D
         {
             // call parent event handler
             Tool.Result result = base.TransferPoint(point);
-            if (result == Tool.Result.Success)
+            if (result == Tool.Result.Done)
             {
                 // Create Object
                 CreateLinePath();
                 this.Poly.Points.Clear();
-                result = Tool.Result.None;
+                result = Tool.Result.GoOn;
             }
             return result;
         }

@@ -32,7 +32,7 @@ public class LineTool : ToolTwoPoints
 		{
 			lineProperties = new Line2DProperties(typeof(BaseLine));
 		}
-		cursor = new CursorStandard(this, CursorStandard.CursorType.Pencil);
+		cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
 	}
 
 	protected override Result TransferPoint(Vector3 point)
@@ -45,7 +45,7 @@ public class LineTool : ToolTwoPoints
 			CreateLine();
 			count = 0;
 		}
-		return Result.OK;
+		return Result.GoOn;
 	}
 
 	private void CreateLine()

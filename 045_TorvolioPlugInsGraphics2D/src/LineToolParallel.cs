@@ -22,13 +22,13 @@ namespace Torvolio.PlugIns.Graphics2D
     private Line2 parallelLine = new Line2();
 
     public LineToolParallel(Document doc, BFoil foil)
-      : base(doc, foil, ResourceHelper.GetString("strLine"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Normal, false)
+      : base(doc, foil, ResourceHelper.GetString("strLine"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Exclusive, false)
     {
       this.restrictToWorkingPlane = false;
       this.properties = (Line2DProperties) Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof (BaseLine), 0);
       if (this.properties == null)
         this.properties = new Line2DProperties(typeof (BaseLine), 0);
-      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.TorvolioTool, (object) this);
+      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, (object) this);
       CyConfigCategory category = GlobalConfig.Categories[categoryName];
       if (category != null)
         this.distance = category.GetValue<double>("Distance", 0.25);
@@ -47,7 +47,7 @@ namespace Torvolio.PlugIns.Graphics2D
       else if (this.count == 1)
         this.optionsControl = (Control) new DistanceOptionsControl((Tool) this);
       // Continue is always returned, so this tool never ends itself through a click.
-      return Tool.Result.Continue;
+      return Tool.Result.GoOn;
     }
 
     public override void ModifyCursorOnReplace(IViewMapGeo viewMap)
@@ -62,8 +62,8 @@ namespace Torvolio.PlugIns.Graphics2D
       Torvolio.CyMath.Vector2 p2 = new Torvolio.CyMath.Vector2(viewMan.WCtoViewManC(this.currentPoint));
       Line2 line = new Line2(p1, p2);
       // A zero-length line has no direction, so it is copied unshifted instead of offset.
-      if (line.p1.NearEqual((Torvolio.CyMath.IVector) line.p2))
-        this.parallelLine.CopyValuesFrom((Torvolio.CyMath.IGeo2D) line);
+      if (line.p1.NearEqual(line.p2))
+        this.parallelLine.CopyValuesFrom(line);
       else
         this.parallelLine = line.CreateParallel(this.distance);
     }
@@ -90,7 +90,7 @@ namespace Torvolio.PlugIns.Graphics2D
         if (Torvolio.CyMath.Util.NearEqual(this.distance, value))
           return;
         this.distance = value;
-        this.UpdateAllViews(ViewUpdateReason.UpdateMisc);
+        this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
       }
     }
 
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.Graphics2D
         return;
       // The last preview line is inserted as is, so the insert relies on the preview having been
       // computed for the final cursor position.
-      Line3 line3 = viewMan.ViewManCtoWC(this.parallelLine);
+      Line3 line3 = viewMan.ViewManCtoWC(new Line3(this.parallelLine));
       BaseLine pObjToInsert = new BaseLine(this.document, viewMan.PrefersViewSpecific, line3.p1, line3.p2, this.properties, true);
       if (pObjToInsert.IsViewSpecific)
         this.document.InsertExclusively((BaseObject) pObjToInsert, this.startViewMap, this.undoText);

@@ -10,9 +10,9 @@ namespace Torvolio.PlugIns.Graphics2D
       // Guards against re-entry while controls are being set, since setting them can raise change
       // events that call back here.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.Nothing;
+        return UpdateDialogDataResult.NoOperation;
       if (!(this.Data is Point2DProperties data))
-        return UpdateDialogDataResult.NoData;
+        return UpdateDialogDataResult.DataTypeInvalid;
       this.updatingDialogData = true;
       UpdateDialogDataResult dialogDataResult;
       // False loads the dialog from the data; true writes the controls back to the data.
@@ -22,7 +22,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.numDiameter.Value = data.Diameter;
         this.optCross.Checked = data.DrawingType == PointDrawingType.CrossMark;
         this.optPoint.Checked = data.DrawingType == PointDrawingType.PointMark;
-        dialogDataResult = UpdateDialogDataResult.Passed;
+        dialogDataResult = UpdateDialogDataResult.DialogUpdated;
       }
       else
       {
@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.Graphics2D
         data.DrawingType = this.optCross.Checked ? PointDrawingType.CrossMark : PointDrawingType.PointMark;
         data.MarkerProps.MarkerColor = this.colColor.Color;
         data.Diameter = this.numDiameter.Value;
-        dialogDataResult = UpdateDialogDataResult.Updated;
+        dialogDataResult = UpdateDialogDataResult.DataValidated;
       }
       this.updatingDialogData = false;
       // The diameter only applies to point marks, so it is disabled for crosses; this runs in both
@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
     private void OnControlChanged(object sender, System.EventArgs e)
     {
-      this.OnDialogPageChanged(sender, (System.EventArgs) new CyDialogChangeEventArgs(DialogChangeReason.OnInput, e));
+      this.OnDialogPageChanged(sender, (System.EventArgs) new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
     }
   }
 }

@@ -15,7 +15,7 @@ namespace Torvolio.PlugIns.Graphics2D
     private readonly Point2DProperties properties;
 
     public PointTool(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Normal)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive)
     {
       this.restrictToWorkingPlane = false;
       // Reuses the shared default properties for BasePoint when registered; otherwise a private
@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.Graphics2D
       // The base result is ignored; every click inserts a point and continues.
       base.TransferPoint(point);
       this.InsertPoint();
-      return Tool.Result.Continue;
+      return Tool.Result.GoOn;
     }
 
     public override BasePropertiesCollList Properties

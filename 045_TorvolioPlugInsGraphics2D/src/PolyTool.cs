@@ -16,13 +16,13 @@ namespace Torvolio.PlugIns.Graphics2D
 		private readonly Filled2DProperties filledProps;
 
 		public PolyTool(Document doc, BFoil foil, string undoText, PolyType polyType)
-			: base(doc, foil, undoText, null, ExclusiveMode.None, polyType)
+			: base(doc, foil, undoText, null, ExclusiveMode.Nestable, polyType)
 		{
 			restrictToWorkingPlane = false;
 			// Uses the registered default properties for BasePoly. If none are registered, it
 			// falls back to outline-and-filled defaults.
 			filledProps = (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(BasePoly), 0);
-			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.OutlineAndFilled);
+			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Poly);
 			CreateDefaultCursor(false);
 		}
 
@@ -41,11 +41,11 @@ namespace Torvolio.PlugIns.Graphics2D
 			Result result = base.OnKeyDown(sender, e, viewMap);
 			// After inserting, the points are cleared and Wait is returned so the tool starts a
 			// new polygon. Finish and TransferPoint follow the same pattern.
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				InsertPoly();
 				Poly.Points.Clear();
-				return Result.Wait;
+				return Result.GoOn;
 			}
 			return result;
 		}
@@ -53,11 +53,11 @@ namespace Torvolio.PlugIns.Graphics2D
 		public override Result Finish(bool aborted)
 		{
 			Result result = base.Finish(aborted);
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				InsertPoly();
 				Poly.Points.Clear();
-				result = Result.Wait;
+				result = Result.GoOn;
 			}
 			return result;
 		}
@@ -65,11 +65,11 @@ namespace Torvolio.PlugIns.Graphics2D
 		protected override Result TransferPoint(Vector3 point)
 		{
 			Result result = base.TransferPoint (point);
-			if (result == Result.Completed)
+			if (result == Result.Done)
 			{
 				InsertPoly();
 				Poly.Points.Clear();
-				result = Result.Wait;
+				result = Result.GoOn;
 			}
 			return result;
 		}

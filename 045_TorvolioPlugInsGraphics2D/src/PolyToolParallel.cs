@@ -23,15 +23,15 @@ namespace Torvolio.PlugIns.Graphics2D
     private Poly2 parallelPoly = new Poly2();
 
     public PolyToolParallel(Document doc, BFoil foil)
-      : base(doc, foil, ResourceHelper.GetString("strPoly"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Normal, PolyType.Filled)
+      : base(doc, foil, ResourceHelper.GetString("strPoly"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Exclusive, PolyType.Polygon)
     {
       this.restrictToWorkingPlane = false;
       // Reuses the shared default properties for BasePoly when registered; otherwise falls back to
       // a private filled polyline set.
       this.properties = (Filled2DProperties) Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof (BasePoly), 0);
       if (this.properties == null)
-        this.properties = new Filled2DProperties(typeof (BasePoly), 0, Filled2DType.Polyline);
-      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.TorvolioTool, (object) this);
+        this.properties = new Filled2DProperties(typeof (BasePoly), 0, Filled2DType.Poly);
+      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, (object) this);
       CyConfigCategory category = GlobalConfig.Categories[categoryName];
       if (category != null)
         this.distance = category.GetValue<double>("Distance", 0.25);
@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.Graphics2D
         // Points are cleared after inserting so the next click starts a fresh polyline rather than
         // extending the inserted one.
         this.Poly.Points.Clear();
-        return Tool.Result.Continue;
+        return Tool.Result.GoOn;
       }
       return result;
     }
@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.InsertParallelPoly();
         this.optionsControl = (Control) null;
         // Unlike the key and click paths, the points are not cleared here.
-        result = Tool.Result.Continue;
+        result = Tool.Result.GoOn;
       }
       return result;
     }
@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.InsertParallelPoly();
         this.optionsControl = (Control) null;
         this.Poly.Points.Clear();
-        result = Tool.Result.Continue;
+        result = Tool.Result.GoOn;
       }
       else if (this.Count == 1)
         this.optionsControl = (Control) new DistanceOptionsControl((Tool) this);
@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.Graphics2D
       Torvolio.CyMath.Vector2 vector2 = new Torvolio.CyMath.Vector2(viewMan.WCtoViewManC(this.currentPoint));
       // The live cursor point is appended as a rubber-band vertex unless it coincides with the
       // last clicked point, which would add a zero-length edge.
-      if (!this.parallelPoly.LastPoint.NearEqual((Torvolio.CyMath.IVector) vector2))
+      if (!this.parallelPoly.LastPoint.NearEqual(vector2))
         this.parallelPoly.Points.Add(vector2);
       // Two coincident points have no direction to offset along, so the preview is left unshifted.
       if (this.parallelPoly.PointCount == 2 && this.parallelPoly.Points[0].NearEqual(this.parallelPoly.Points[1]))
@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.Graphics2D
         if (Torvolio.CyMath.Util.NearEqual(this.distance, value))
           return;
         this.distance = value;
-        this.UpdateAllViews(ViewUpdateReason.UpdateMisc);
+        this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
       }
     }
 
@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.Graphics2D
       // An open polyline of three or more points whose ends meet is treated as closed, and the
       // duplicate end point is dropped so the offset joins at the corner instead of leaving a
       // seam.
-      if (!this.parallelPoly.Closed && this.parallelPoly.Points.Count > 2 && this.parallelPoly.FirstPoint.NearEqual((Torvolio.CyMath.IVector) this.parallelPoly.LastPoint))
+      if (!this.parallelPoly.Closed && this.parallelPoly.Points.Count > 2 && this.parallelPoly.FirstPoint.NearEqual(this.parallelPoly.LastPoint))
       {
         this.parallelPoly.Closed = true;
         this.parallelPoly.Points.RemoveAt(this.parallelPoly.PointCount - 1);
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.Graphics2D
       this.parallelPoly.MoveEdgesParallel(this.distance);
       // The offset is done in view coordinates and converted back to world coordinates only for
       // the inserted object.
-      Poly3 points = viewMan.ViewManCtoWC(this.parallelPoly);
+      Poly3 points = viewMan.ViewManCtoWC(new Poly3(this.parallelPoly));
       BasePoly pObjToInsert = new BasePoly(this.document, viewMan.PrefersViewSpecific, points, this.properties, false, true);
       if (pObjToInsert.IsViewSpecific)
         this.document.InsertExclusively((BaseObject) pObjToInsert, this.startViewMap, this.undoText);

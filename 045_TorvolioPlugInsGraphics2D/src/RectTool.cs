@@ -19,13 +19,13 @@ namespace Torvolio.PlugIns.Graphics2D
 		private readonly Filled2DProperties filledProps;
 
 		public RectTool(Document doc, BFoil foil, string undoText, int nPoints, RectType rectType)
-			: base(doc, foil, undoText, null, ExclusiveMode.None, nPoints, rectType)
+			: base(doc, foil, undoText, null, ExclusiveMode.Nestable, nPoints, rectType)
 		{
 			restrictToWorkingPlane = false;
-			adjustAtObjectFlags = SnapOnObjectFlags.VertPoints | SnapOnObjectFlags.SegmentOrEdgePoints;
+			adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Edge;
 			filledProps = (Filled2DProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseRect), 0);
 			// Falls back to filled-only defaults if no properties are registered for BaseRect.
-			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BaseRect), 0, Filled2DType.Filled);
+			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BaseRect), 0, Filled2DType.Rectangle);
 			CreateDefaultCursor(false);
 		}
 
@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			if (base.TransferPoint(point) == Result.Completed)
+			if (base.TransferPoint(point) == Result.Done)
 			{
 				InsertRect();
 				// Points and Count are both reset so the next click starts a new rectangle. Wait
@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				Points.Clear();
 				Count = 0;
 			}
-			return Result.Wait;
+			return Result.GoOn;
 		}
 
 		protected virtual BaseRect CreateBaseRect(bool viewSpecific, Vector3 p1, Vector3 p2, Vector3 p3, Vector3 p4, bool showUserMessage)
@@ -100,17 +100,17 @@ namespace Torvolio.PlugIns.Graphics2D
 						Vector2 point1 = new Vector2(vMap2.WCtoViewManC(Points[1]));
 						Vector2 point2 = new Vector2(point0.x, point1.y);
 						Vector2 point3 = new Vector2(point1.x, point0.y);
-						Vector3 p1 = vMap2.ViewManCtoWC(point0);
-						Vector3 p2 = vMap2.ViewManCtoWC(point2);
-						Vector3 p3 = vMap2.ViewManCtoWC(point1);
-						Vector3 p4 = vMap2.ViewManCtoWC(point3);
+						Vector3 p1 = vMap2.ViewManCtoWC(new Vector3(point0));
+						Vector3 p2 = vMap2.ViewManCtoWC(new Vector3(point2));
+						Vector3 p3 = vMap2.ViewManCtoWC(new Vector3(point1));
+						Vector3 p4 = vMap2.ViewManCtoWC(new Vector3(point3));
 						BaseRect rect;
 						if ((rect = CreateBaseRect(viewSpecific, p1, p2, p3, p4, true)) == null) return;
 						if (rect.IsViewSpecific) document.InsertExclusively(rect, currentViewMap, undoText);
 						else document.Insert(rect, foil, undoText);
 					}
 					break;
-				case RectType.Diagonal:
+				case RectType.Rotated:
 					{
 						// Points 0 and 1 form one edge, and the third point's perpendicular offset
 						// from that line places the opposite edge. E.g. edge (0,0)-(4,0) with

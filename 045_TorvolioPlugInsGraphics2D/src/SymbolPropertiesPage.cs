@@ -77,10 +77,10 @@ namespace Torvolio.PlugIns.Graphics2D
 		{
 			// Guards against re-entry, because setting control values below raises change events
 			// that would call back into this method.
-			if (updatingDialogData) return UpdateDialogDataResult.None;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 
 			symbolProps = Data as SymbolProperties;
-			if (symbolProps == null) return UpdateDialogDataResult.ErrorLoadingData;
+			if (symbolProps == null) return UpdateDialogDataResult.DataTypeInvalid;
 
 			updatingDialogData = true;
 
@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				chkChangeFillProps.Checked = symbolProps.FillProps != null;
 				chkChangeLineProps.Checked = symbolProps.LineProps != null;
 				txtObjecName.Text = symbolProps.ObjectName;
-				result = UpdateDialogDataResult.SetDialogDataOk;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else	// get dialog data
 			{
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				{
 					foreach (int v2dStructIndex in symbolProps.EmptyFillPropsIndizies)
 					{
-						symbol.V2DObjects[v2dStructIndex].FillProps.FillStyle = FillStyle.None;
+						symbol.V2DObjects[v2dStructIndex].FillProps.FillStyle = FillStyle.Empty;
 					}
 				}
 				// assign all misc dialog data
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				symbolProps.KeepWidth = optKeepWidth.Checked;
 				symbolProps.ObjectName = txtObjecName.Text;
 				UpdatePreview();
-				result = UpdateDialogDataResult.GetDialogDataOk;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			// Runs in both directions so the dependent dimension is recomputed and shown in the
 			// editors.

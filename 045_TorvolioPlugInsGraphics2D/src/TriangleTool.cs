@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.Graphics2D
         /// <param name="undoText">The localized undo text of this command.</param>
         /// <param name="triangleType">The type of the triangle tool.</param>
         public TriangleTool(Document doc, BFoil foil, string undoText, TriangleType triangleType)
-            : base(doc, foil, undoText, null, ExclusiveMode.None, triangleType)
+            : base(doc, foil, undoText, null, ExclusiveMode.Nestable, triangleType)
         {
             // redefine some values
             this.restrictToWorkingPlane = false;
@@ -77,14 +77,14 @@ namespace Torvolio.PlugIns.Graphics2D
             Tool.Result result = base.OnKeyDown(sender, e, viewMap);
             // Success from the base means three points are in. The triangle is created here and
             // None is returned in place of Success.
-            if (result == Tool.Result.Success)
+            if (result == Tool.Result.Done)
             {
                 // Create Object
                 CreateTriangle();
                 // Count is reset only after CreateTriangle has read the triangle, so collecting
                 // starts over.
                 base.Count = 0;
-                return Tool.Result.None;
+                return Tool.Result.GoOn;
             }
             return result;
         }
@@ -96,12 +96,12 @@ namespace Torvolio.PlugIns.Graphics2D
         public override Tool.Result Finish(bool aborted)
         {
             Tool.Result result = base.Finish(aborted);
-            if (result == Tool.Result.Success)
+            if (result == Tool.Result.Done)
             {
                 // Create Object
                 CreateTriangle();
                 base.Count = 0;
-                result = Tool.Result.None;
+                result = Tool.Result.GoOn;
             }
             return result;
         }
@@ -114,12 +114,12 @@ namespace Torvolio.PlugIns.Graphics2D
         {
             // call parent event handler
             Tool.Result result = base.TransferPoint(point);
-            if (result == Tool.Result.Success)
+            if (result == Tool.Result.Done)
             {
                 // Create Object
                 CreateTriangle();
                 base.Count = 0;
-                result = Tool.Result.None;
+                result = Tool.Result.GoOn;
             }
             return result;
         }

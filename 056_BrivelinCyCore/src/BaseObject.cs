@@ -486,6 +486,10 @@ namespace Torvolio.CyCore
 
 		public virtual void OnDeserializationFinished()
 		{
+			foreach (BaseProperties props in this.objectProps)
+			{
+				props.OnDeserializationFinished();
+			}
 		}
 
 		/// <summary>
@@ -644,7 +648,8 @@ namespace Torvolio.CyCore
 				: modifiedDataObjects != null && modifiedDataObjects.Count == this.objectProps.Count;
 			for (int i = 0; result && this.dataObjects.Count == 0 && i < modifiedDataObjects.Count; i++)
 			{
-				this.objectProps[i].CopyValuesFrom((CyDialogData)modifiedDataObjects[i]);
+				if (modifiedDataObjects[i] != null && modifiedDataObjects[i].GetType() == this.objectProps[i].GetType())
+					this.objectProps[i].CopyValuesFrom((CyDialogData)modifiedDataObjects[i]);
 			}
 			this.FireAppliedData(new AppliedDataEventArgs(modifiedDataObjects, eventArgs));
 			return result;
@@ -659,10 +664,7 @@ namespace Torvolio.CyCore
 				return false;
 			}
 
-			bool result = this.dataObjects.Count > 0 ? base.ApplyDataToObject(modifiedData, eventArgs)
-				: modifiedData != null && modifiedData.DataIndex < this.objectProps.Count;
-			if (result && this.dataObjects.Count == 0)
-				this.objectProps[modifiedData.DataIndex].CopyValuesFrom(modifiedData);
+			bool result = base.ApplyDataToObject(modifiedData, eventArgs);
 			this.FireAppliedData(new AppliedDataEventArgs(modifiedData, eventArgs));
 			return result;
 		}

@@ -189,6 +189,14 @@ namespace Torvolio.CyCore
 			}
 		}
 
+		/// <summary>
+		/// Called by the owning object once the document it belongs to is loaded (the properties' parent
+		/// is known by then).
+		/// </summary>
+		public virtual void OnDeserializationFinished()
+		{
+		}
+
 		public override void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			base.GetObjectData(info, context);

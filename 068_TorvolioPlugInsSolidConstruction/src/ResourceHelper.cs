@@ -8,7 +8,7 @@ namespace Torvolio.PlugIns.SolidConstruction
 	/// <summary>
 	/// Resource Helper
 	/// </summary>
-	public sealed class ResourceHelper : IResourceReader
+	public sealed class ResourceHelper : Torvolio.PrilaZo.Globalization.IResourceReader
 	{
 		//**********************
 		#region Static Data

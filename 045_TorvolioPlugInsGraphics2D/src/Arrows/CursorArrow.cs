@@ -55,13 +55,13 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 // still on the start point.
                 if (this.m_FirstPoint.NearEqual(this.m_CurrPoint)) return;
 
-                Vector2 startPoint = viewMap2D.WCtoViewManC(this.m_FirstPoint);
-                Vector2 endPoint = viewMap2D.WCtoViewManC(this.m_CurrPoint);
+                Vector2 startPoint = viewMap2D.WorldCtoViewManC(this.m_FirstPoint);
+                Vector2 endPoint = viewMap2D.WorldCtoViewManC(this.m_CurrPoint);
 
                 Poly2 arrowPoly = BaseArrow.GetArrowPoly2D(arrowProps, startPoint, endPoint, null);
 
                 this.Lines3D.Clear();
-                this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(arrowPoly));
+                this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(new Poly3(arrowPoly)));
 
                 // The preview lines are already in world coordinates, so the cursor position
                 // passed to the base is an empty vector.

@@ -52,8 +52,8 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                     // A zero-length first segment has no direction, so nothing is drawn.
                     if (this.m_FirstPoint.NearEqual(this.m_SecondPoint)) return;
 
-                    Vector2 startPoint = viewMap2D.WCtoViewManC(this.m_FirstPoint);
-                    Vector2 angledPoint = viewMap2D.WCtoViewManC(this.m_SecondPoint);
+                    Vector2 startPoint = viewMap2D.WorldCtoViewManC(this.m_FirstPoint);
+                    Vector2 angledPoint = viewMap2D.WorldCtoViewManC(this.m_SecondPoint);
 
                     arrowPoly = BaseArrow.GetArrowPoly2D(arrowProps, startPoint, angledPoint, null);
                 }
@@ -66,9 +66,9 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                     // drawn.
                     if (this.m_SecondPoint.NearEqual(this.m_FirstPoint) || this.m_SecondPoint.NearEqual(point)) return;
 
-                    Vector2 startPoint = viewMap2D.WCtoViewManC(this.m_FirstPoint);
-                    Vector2 angledPoint = viewMap2D.WCtoViewManC(this.m_SecondPoint);
-                    Vector2 currPoint = viewMap2D.WCtoViewManC(point);
+                    Vector2 startPoint = viewMap2D.WorldCtoViewManC(this.m_FirstPoint);
+                    Vector2 angledPoint = viewMap2D.WorldCtoViewManC(this.m_SecondPoint);
+                    Vector2 currPoint = viewMap2D.WorldCtoViewManC(point);
 
                     arrowPoly = BaseArrow.GetArrowPoly2D(arrowProps, startPoint, angledPoint, currPoint);
                 }
@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 if (arrowPoly != null)
                 {
                     this.Lines3D.Clear();
-                    this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(arrowPoly));
+                    this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(new Poly3(arrowPoly)));
                 }
 
                 base.Draw(graphics, viewMap, new Vector3());

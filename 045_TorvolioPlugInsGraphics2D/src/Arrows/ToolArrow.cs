@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 // arrow without leaving the tool.
                 count = 0;
             }
-            return Result.OK;
+            return Result.GoOn;
         }
 
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
@@ -62,8 +62,8 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             Result keyDown = base.OnKeyDown(sender, e, viewMap);
             // A free point from the base handler counts as handled here and is not passed further
             // up.
-            if (keyDown == Result.YesPointFree) return Result.OK;
-            if (keyDown == Result.OK)
+            if (keyDown == Result.Point) return Result.GoOn;
+            if (keyDown == Result.GoOn)
             {
                 // Once no point is pending, a handled key also closes the tool options window.
                 if (Count == 0 && optionsControl != null)
@@ -78,7 +78,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             // class, not on release here.
             if (e.Button == MouseButtons.Right)
                 base.OnMouseUp(sender, e, viewMap, contextMenu);
-            return Result.OK;
+            return Result.GoOn;
         }
 
         public override void OnPropertiesChanged(int caseID, DialogEventArgs e)
@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
         {
             // Refreshes the views before inserting, so the rubber-band preview does not stay on
             // screen.
-            UpdateAllViews(ViewUpdateReason.General);
+            UpdateAllViews(ViewUpdateReason.ChangeInView);
 
             bool flag = false;
             ViewMan2D viewMan2D = startViewMap.ViewMan as ViewMan2D;
@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                     if (obj != null)
                     {
                         document.DocUndoManager.RemoveOneEntry();
-                        document.Remove(obj as BaseObject, Document.UndoMode.Action);
+                        document.Remove(obj as BaseObject, Document.UndoMode.None);
                     }
                 }
             }
@@ -156,11 +156,11 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 
         void ApplyProperties()
         {
-            UpdateAllViews(ViewUpdateReason.General);
+            UpdateAllViews(ViewUpdateReason.ChangeInView);
             // Reinitialising the arrow cursor makes the preview show the new settings.
             if(cursor is CursorArrow)
                 ((CursorArrow)cursor).Initialize();
-            UpdateAllViews(ViewUpdateReason.Selection);
+            UpdateAllViews(ViewUpdateReason.SelectionChanged);
         }
 
         public override BasePropertiesCollList Properties

@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 				this.Count = 0;
             }
 
-			return Result.OK;
+			return Result.GoOn;
         }
 
 		public override void OnPropertiesChanged(int caseID, Torvolio.PrilaZo.Windows.Forms.DialogEventArgs e)
@@ -69,19 +69,19 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 		private void OnApply()
 		{
             // Draw a "Gomilla" before removing it
-            this.UpdateAllViews(ViewUpdateReason.Standard);
+            this.UpdateAllViews(ViewUpdateReason.ChangeInView);
 
             // Quit the gomilla if it's an ArrowCursor
             if (this.cursor is CursorArrow cursor) cursor.Initialize();
 
             // Do a complete redraw
-            this.UpdateAllViews(ViewUpdateReason.Complete);
+            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
         }
 
         private void CreateObject()
 		{
             // Draw a "Gomilla" before removing it
-            this.UpdateAllViews(ViewUpdateReason.Standard);
+            this.UpdateAllViews(ViewUpdateReason.ChangeInView);
 
             // Check is Active map is a View Specific one
             bool ViewSpecific = false;
@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 					if (obj != null)
 					{
 						this.document.DocUndoManager.RemoveOneEntry();
-						this.document.Remove(obj as BaseObject, Document.UndoMode.NotAppendToCurrent);
+						this.document.Remove(obj as BaseObject, Document.UndoMode.None);
 					}
 				}
             }

@@ -246,7 +246,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         /// Creates a new tool.
         /// </summary>
         public ToolCreateContour(Document doc, BFoil foil, BaseObject sourceObject)
-            : base(doc, foil, null, null, ExclusiveMode.SingleShot)
+            : base(doc, foil, null, null, ExclusiveMode.Exclusive)
         {
 			// Only perform this tool within a 2D-view.
 			restrictToStartViewMap=true;
@@ -296,7 +296,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			if (srcObject != null)
 			{
                 LocalCreateCompleteContour();
-                return Result.OK;
+                return Result.Done;
 			}
 			else return base.TransferObject ();
 		}
@@ -631,7 +631,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			collSegments.Add (srcObject);
 
             // Supress refreshing (#16401).
-            bool refreshed = document.DisableAllViewMans(ViewManEnableToggleFlags.Graphics | ViewManEnableToggleFlags.Command);
+            bool refreshed = document.DisableAllViewMans(ViewManEnableToggleFlags.Visualization | ViewManEnableToggleFlags.Tools);
 			try
 			{
                 string toolText = ResourceHelper.GetString("strToolCreateContour");
@@ -640,11 +640,11 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				// Delete the source objects in an undo entry.
 				string createCompleteUndoText = string.Format ("{0} ({1} 1//2)", toolText, stepText);
 				// Step one records the removal of every chained object in one undoable entry.
-				document.DocUndoManager.OpenEntry (UndoManager.UndoType.UndoRedo, createCompleteUndoText, null, false);
+				document.DocUndoManager.OpenEntry (UndoManager.UndoType.Deleted, createCompleteUndoText, null, false);
 				foreach (IBaseObject iObj in collSegments)
 				{
 					BaseObject bObj=iObj as BaseObject;
-					document.Remove (bObj, Document.UndoMode.Record);
+					document.Remove (bObj, Document.UndoMode.CreateItem);
 				}
 				document.DocUndoManager.CloseEntry ();
 
@@ -652,7 +652,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                 string createContourUndoText = string.Format("{0} ({1} 2//2)", toolText, stepText);
                 // Step two records the insertion of the new polygon as a second entry, giving the
                 // two undo steps shown in the texts.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, createContourUndoText, null, false);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, createContourUndoText, null, false);
 
 				// Arc and polygon sources pass on their filled properties. A line source falls
 				// back to the default polygon properties.

@@ -32,7 +32,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     #region ctor
 
     public ToolCopyParallel(Document doc, BFoil foil, BaseObject sourceObject)
-      : base(doc, foil, null, null, ExclusiveMode.None)
+      : base(doc, foil, null, null, ExclusiveMode.Nestable)
     {
       restrictToWorkingPlane = false;
       restrictToStartViewMap = true;
@@ -98,20 +98,20 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     {
       Result ret = base.Finish(aborted);
 
-      if (!aborted && ret == Result.DataReceivedAbortCurrActionAndFinish)
+      if (!aborted && ret == Result.Done)
       {
         // Zero copies or no source object finish without an undo entry.
         if (this.sourceObject == null || this.options.NumberOfCopies == 0)
         {
-          return Result.DataReceivedAbortCurrActionAndFinish;
+          return Result.Done;
         }
 
         CreateObjectsOrPreview();
 
         // Go one step back, i.e. the last actual construction step
-        document.ToolStack.Pop(Result.DataReceivedAbortCurrActionAndFinish);
+        document.ToolStack.Pop(Result.Done);
 
-        return Result.DataReceivedAbortCurrActionAndFinish;
+        return Result.Done;
       }
 
       return ret;
@@ -132,12 +132,12 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
     public override Result OnMouseEnter(Object sender, EventArgs e, IViewMapGeo viewMap)
     {
-      return Result.ContinueInput;
+      return Result.GoOn;
     }
 
     public override Result OnMouseLeave(Object sender, EventArgs e, IViewMapGeo viewMap)
     {
-      return Result.ContinueInput;
+      return Result.GoOn;
     }
 
     /// <summary>
@@ -156,12 +156,12 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
       SetStatusbarText();
 
-      return Result.ContinueInput;
+      return Result.GoOn;
     }
 
     public override Result MouseDownResult()
     {
-      return Result.ContinueInput;
+      return Result.GoOn;
     }
 
     #endregion BaseTool
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     /// </summary>
     public void UpdateCursor()
     {
-      UpdateAllViews(ViewUpdateReason.Settings);
+      UpdateAllViews(ViewUpdateReason.ReplaceCursor);
 
       var copyParallelCursor = cursor as CursorCopyParallel;
       if (copyParallelCursor != null)
@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
     private void LoadConfig()
     {
-      string categoryName = Torvolio.PrilaZo.GlobalConfig.GetCategoryName(CyConfigCategoryType.Core, this);
+      string categoryName = Torvolio.PrilaZo.GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, this);
       CyConfigCategory category = Torvolio.PrilaZo.GlobalConfig.Categories[categoryName];
       if (category != null)
       {
@@ -236,12 +236,12 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         return;
       }
 
-      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.ToolPreviewObjects |
-                                              ViewManEnableToggleFlags.Highlighting);
+      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools |
+                                              ViewManEnableToggleFlags.Visualization);
 
       try
       {
-        document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectCreation, ResourceHelper.GetString("strToolCopyParallel"));
+        document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, ResourceHelper.GetString("strToolCopyParallel"));
 
         BaseLine line = sourceObject as BaseLine;
         if (line != null)
@@ -256,18 +256,18 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
             BaseLine bl = new BaseLine(
                 document,
                 sourceObject.IsViewSpecific,
-                viewMan.ViewManCtoWC(lineGeoPara.p1),
-                viewMan.ViewManCtoWC(lineGeoPara.p2),
+                viewMan.ViewManCtoWC(new Vector3(lineGeoPara.p1)),
+                viewMan.ViewManCtoWC(new Vector3(lineGeoPara.p2)),
                 line.LineProps,
                 true);
 
             if (sourceObject.IsViewSpecific)
             {
-              document.InsertExclusively(bl, startViewMap, Document.UndoMode.AddToInternalEntry);
+              document.InsertExclusively(bl, startViewMap, Document.UndoMode.CreateItem);
             }
             else
             {
-              document.Insert(bl, foil, Document.UndoMode.AddToInternalEntry);
+              document.Insert(bl, foil, Document.UndoMode.CreateItem);
             }
 
             dist += options.Distance + (k + 1) * options.IncreaseDistance;
@@ -290,16 +290,16 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
               BasePoly bp = new BasePoly(
                  document,
                  sourceObject.IsViewSpecific,
-                 viewMan.ViewManCtoWC(polyGeoCopy),
+                 viewMan.ViewManCtoWC(new Poly3(polyGeoCopy)),
                  poly.Props2D);
 
               if (sourceObject.IsViewSpecific)
               {
-                document.InsertExclusively(bp, startViewMap, Document.UndoMode.AddToInternalEntry);
+                document.InsertExclusively(bp, startViewMap, Document.UndoMode.CreateItem);
               }
               else
               {
-                document.Insert(bp, foil, Document.UndoMode.AddToInternalEntry);
+                document.Insert(bp, foil, Document.UndoMode.CreateItem);
               }
             }
 

@@ -45,7 +45,6 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			RestrictToWorkingPlane = false;
 			RestrictToStartViewMap = true;
 
-			flags |= ToolFlags.SupportsLtrSelection;
 
 			viewMan = startViewMap.ViewMan as ViewMan2D;
 			if(viewMan == null)
@@ -90,12 +89,12 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 		public override Result Finish(bool aborted)
 		{
 			Result result = base.Finish(aborted);
-			if(!aborted && result == Result.Success)
+			if(!aborted && result == Result.Done)
 			{
 				CursorSplitLines loc = cursor as CursorSplitLines;
 				// Finishing with no piece marked leaves the drawing unchanged.
 				if (loc == null || loc.SegmentsToDel.Count == 0)
-					return Result.Ignore;
+					return Result.GoOn;
 				PerformOperation();
 			}
 			return result;
@@ -103,12 +102,12 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			UpdateAllViews(ViewUpdateReason.Update);
+			UpdateAllViews(ViewUpdateReason.ChangeInView);
 			currentPoint = point;
 
 			CursorSplitLines cur = cursor as CursorSplitLines;
 			if(cur == null)
-				return Result.Success;
+				return Result.Done;
 
 			// prepare the nearest line
 			cur.CurrentSegment = null;
@@ -126,10 +125,10 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			// Holding Shift keeps the tool open to mark more pieces; a plain click applies the
 			// split.
 			if ((Control.ModifierKeys & Keys.Shift) == Keys.Shift)
-				return Result.Continue;
+				return Result.GoOn;
 
 			PerformOperation();
-			return Result.Success;
+			return Result.Done;
 		}
 
 		public override void ModifyCursorOnReplace(IViewMapGeo viewMap)
@@ -160,11 +159,11 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 		{
 			
 			Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Result.Success)
+			if (result == Result.Done)
 			{
 				CursorSplitLines loc = cursor as CursorSplitLines;
 				if (loc == null || loc.SegmentsToDel.Count == 0)
-					return Result.Ignore;
+					return Result.GoOn;
 				PerformOperation();
 			}
 			return result;
@@ -344,7 +343,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			{
 				// An end or point snap picks the first piece with that endpoint, so a shared
 				// endpoint selects the piece listed first.
-				if (snapInfo[0].Type == SnapData.SnapType.End || snapInfo[0].Type == SnapData.SnapType.Point)
+				if (snapInfo[0].Type == SnapData.SnapType.Point)
 				{
 					foreach (Line2 line in inplaceLines)
 					{
@@ -355,7 +354,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 						}
 					}
 				}
-				else if (snapInfo[0].Type == SnapData.SnapType.Curve)
+				else if (snapInfo[0].Type == SnapData.SnapType.Line)
 				{
 					Vector2 current = new Vector2(viewMan.WCtoViewManC(currentPoint));
 					result = inplaceLines.GetNearestLine(current);
@@ -392,7 +391,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			if(resultingList.Count == 0)
 				return;
 
-			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.SnapPoints);
+			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.Geometric);
 			try
 			{
 				BaseLine line = sourceObj as BaseLine;
@@ -410,7 +409,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 					document.ViewManRemove(line);
 					// The original object keeps the first piece and its identity; every further
 					// piece is a clone of it.
-					Line3 segment = viewMan.ViewManCtoWC(resultingList[0]);
+					Line3 segment = viewMan.ViewManCtoWC(new Line3(resultingList[0]));
 					line.StartPoint.CopyValuesFrom(segment.p1);
 					line.EndPoint.CopyValuesFrom(segment.p2);
 					document.ViewManInsert(line);
@@ -419,16 +418,16 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					if(resultingList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
 
 						for(int i = 1; i < resultingList.Count; i++)
 						{
 							BaseLine clone = (BaseLine)line.Clone();
-							Line3 resultingInWC = viewMan.ViewManCtoWC(resultingList[i]);
+							Line3 resultingInWC = viewMan.ViewManCtoWC(new Line3(resultingList[i]));
 							clone.StartPoint.CopyValuesFrom(resultingInWC.p1);
 							clone.EndPoint.CopyValuesFrom(resultingInWC.p2);
 
-							document.Insert(clone, foil, Document.UndoMode.Add);
+							document.Insert(clone, foil, Document.UndoMode.CreateItem);
 						}
 
 						document.DocUndoManager.CloseEntry();
@@ -452,21 +451,21 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 					document.DocUndoManager.AddElement(poly);
 
 					document.ViewManRemove(poly);
-					poly.Polygon.CopyValuesFrom(viewMan.ViewManCtoWC(polyList[0]));
+					poly.Polygon.CopyValuesFrom(viewMan.ViewManCtoWC(new Poly3(polyList[0])));
 					document.ViewManInsert(poly);
 
 					document.DocUndoManager.CloseEntry();
 
 					if(polyList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
 
 						for(int i = 1; i < polyList.Count; i++)
 						{
 							BasePoly clone = (BasePoly)(poly.Clone());
-							clone.Polygon.CopyValuesFrom(viewMan.ViewManCtoWC(polyList[i]));
+							clone.Polygon.CopyValuesFrom(viewMan.ViewManCtoWC(new Poly3(polyList[i])));
 
-							document.Insert(clone, foil, Document.UndoMode.Add);
+							document.Insert(clone, foil, Document.UndoMode.CreateItem);
 						}
 
 						document.DocUndoManager.CloseEntry();

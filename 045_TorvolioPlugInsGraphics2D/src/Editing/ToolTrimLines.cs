@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     #region ctor
 
     public ToolTrimLines(Document doc, BFoil foil, BaseObject sourceObject)
-      : base(doc, foil, null, null, ExclusiveMode.Commanded)
+      : base(doc, foil, null, null, ExclusiveMode.Exclusive)
     {
       restrictToWorkingPlane = false;
       restrictToStartViewMap = true;
@@ -105,14 +105,14 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     protected override Result TransferPoint(Vector3 point)
     {
       // Needed to keep the current point updated
-      UpdateAllViews(ViewUpdateReason.Settings);
+      UpdateAllViews(ViewUpdateReason.ReplaceCursor);
 
       currentPoint = point;
 
       var trimLinesCursor = cursor as CursorTrimLines;
       if (trimLinesCursor == null)
       {
-        return Result.DataReceivedAbortCurrActionAndFinish;
+        return Result.Done;
       }
 
       // The cutting edge is copied so later snaps that replace the cursor's line do not move the
@@ -136,18 +136,18 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
               resultingTrimResultState == TrimResultState.ClipAndExtend)
           {
             state++;
-            return Result.ContinueInput;
+            return Result.GoOn;
           }
           else if (resultingTrimResultState == TrimResultState.Extension)
           {
             FinishTool();
-            return Result.DataReceivedAbortCurrActionAndFinish;
+            return Result.Done;
           }
           else if (resultingTrimResultState == TrimResultState.NothingToDo)
           {
             // A touch exactly at an end point leaves nothing to change, so the tool finishes
             // without an undo entry.
-            return Result.DataReceivedAbortCurrActionAndFinish;
+            return Result.Done;
           }
         }
       }
@@ -157,11 +157,11 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
             resultingTrimResultState == TrimResultState.ClipAndExtend)
         {
           FinishTool();
-          return Result.DataReceivedAbortCurrActionAndFinish;
+          return Result.Done;
         }
       }
 
-      return Result.ContinueInput;
+      return Result.GoOn;
     }
 
     public override void ModifyCursorOnReplace(IViewMapGeo viewMap)
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
       if (state == 0) //Clipping line selection
       {
         // Only a curve snap can serve as cutting edge; any other snap clears the preview edge.
-        if (snapInfo != null && snapInfo.Count > 0 && snapInfo[0].Type == SnapType.Curve)
+        if (snapInfo != null && snapInfo.Count > 0 && snapInfo[0].Type == SnapType.Line)
         {
           trimLinesCursor.ClipLine = snapInfo[0].SnapLine;
         }
@@ -487,8 +487,8 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         return;
       }
 
-      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.ToolPreviewObjects |
-                                              ViewManEnableToggleFlags.Highlighting);
+      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools |
+                                              ViewManEnableToggleFlags.Visualization);
 
       try
       {
@@ -498,7 +498,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           Line2 lineToClip = new Line2(new Vector2(clipViewMan.WCtoViewManC(line.StartPoint)),
                                        new Vector2(clipViewMan.WCtoViewManC(line.EndPoint)));
 
-          document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectRedim,
+          document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed,
             ResourceHelper.GetString("strToolTrimLinesUndo"));
 
           document.DocUndoManager.AddElement(line);
@@ -508,7 +508,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           document.ViewManRemove(line, false);
 
           IntersectionResult intersectionResult = intersectionResults[0];
-          Vector3 interception3d = clipViewMan.ViewManCtoWC(intersectionResult.Intersection2);
+          Vector3 interception3d = clipViewMan.ViewManCtoWC(new Vector3(intersectionResult.Intersection2));
 
           if (resultingTrimResultState == TrimResultState.Clipping)
           {
@@ -611,26 +611,26 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           string undoText = newPolysWhileTrimming.Count > 1 ?
             string.Format("{0} ({1} 1//2)", str1, str2) : str1;
 
-          document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectRedim, undoText);
+          document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
 
           document.DocUndoManager.AddElement(poly);
           document.ViewManRemove(poly, false);
-          poly.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(newPolysWhileTrimming[0]));
+          poly.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(new Poly3(newPolysWhileTrimming[0])));
           document.ViewManInsert(poly, false);
 
           document.DocUndoManager.CloseEntry();
 
           if (newPolysWhileTrimming.Count > 1)
           {
-            document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectCreation,
+            document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted,
               string.Format("{0} ({1} 2//2)", str1, str2));
             for (int i = 1; i < newPolysWhileTrimming.Count; i++)
             {
               BasePoly bp =
                 (BasePoly)poly.Clone();
-              bp.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(newPolysWhileTrimming[i]));
+              bp.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(new Poly3(newPolysWhileTrimming[i])));
 
-              document.Insert(bp, this.foil, Document.UndoMode.AddToInternalEntry);
+              document.Insert(bp, this.foil, Document.UndoMode.CreateItem);
             }
             document.DocUndoManager.CloseEntry();
           }

@@ -129,20 +129,20 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			UpdateAllViews(ViewUpdateReason.Update);
+			UpdateAllViews(ViewUpdateReason.ChangeInView);
 			currentPoint = point;
 
 			CursorTrimTwoLines cur = cursor as CursorTrimTwoLines;
 			if (cur == null)
-				return Result.Failure;
+				return Result.GoOn;
 
 			// targetLine is set only by PrepareTargetRepresentation, so a click before a target is
 			// chosen does nothing.
 			if (sourceObj == null || targetObj == null || targetLine == null)
-				return Result.Failure;
+				return Result.GoOn;
 
 			PerformOperation();
-			return Result.Success;
+			return Result.Done;
 		}
 
 		public override Result TransferObject()
@@ -150,14 +150,14 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			// Clipping needs a click to pick the kept side, so the tool keeps running; a pure
 			// extension has only one outcome and is applied at once.
 			if (trimResult == TrimResultState.Clipping || trimResult == TrimResultState.ClipAndExtend)
-				return Result.Continue;
+				return Result.GoOn;
 			if(trimResult == TrimResultState.Extension)
 			{
 				PerformOperation();
-				return Result.Success;
+				return Result.Done;
 			}
 			if(trimResult == TrimResultState.NothingToDo)
-				return Result.Success;
+				return Result.Done;
 
 			return base.TransferObject();
 		}
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 			// Views are disabled during the edit so tools and snap points are not rebuilt for each
 			// intermediate change; they are re-enabled only if this call disabled them.
-			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.SnapPoints);
+			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.Geometric);
 			try
 			{
 				BaseLine line = sourceObj as BaseLine;
@@ -370,7 +370,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 					IntersectionResult intRes = intResults[0];
 					// The intersection was computed in view coordinates and is mapped back to
 					// world coordinates before being written.
-					Vector3 p = viewMan.ViewManCtoWC(intRes.Intersection2);
+					Vector3 p = viewMan.ViewManCtoWC(new Vector3(intRes.Intersection2));
 
 					if (intRes.LambdaA < 0 || intRes.LambdaA > 1)
 					{

@@ -1872,7 +1872,7 @@ namespace Torvolio.CyCore.Tools
 			return info.Count > 0;
 		}
 
-		protected void UpdateSnapInfo()
+		protected virtual void UpdateSnapInfo()
 		{
 			// snapInfo is replaced by a new instance every call, so the previous result stays in
 			// lastSnapInfo.

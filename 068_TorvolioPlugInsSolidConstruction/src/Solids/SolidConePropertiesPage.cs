@@ -14,7 +14,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 {
 	#region SolidConePropertiesPage
 
-	public partial class SolidConePropertiesPage : Torvolio.CyGUI.Controls.CsgNodeDialogPage
+	public partial class SolidConePropertiesPage : CsgNodeDialogPage
 	{
 		#region Dialog components and variables
 		private System.Windows.Forms.TextBox txtName;

@@ -14,7 +14,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 {
 	#region SolidSpherePropertiesPage
 
-	public partial class SolidSpherePropertiesPage : Torvolio.CyGUI.Controls.CsgNodeDialogPage
+	public partial class SolidSpherePropertiesPage : CsgNodeDialogPage
 	{
 		#region Dialog components and variables
 		private System.Windows.Forms.TextBox txtName;

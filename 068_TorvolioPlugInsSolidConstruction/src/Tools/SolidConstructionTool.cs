@@ -10,7 +10,6 @@ using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.CySolid.Csg;
 using Torvolio.PrilaZo.IO;
 using Torvolio.PrilaZo.Windows.Forms;

@@ -5,7 +5,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 using Torvolio.CySolid.Csg;
 
 namespace Torvolio.PlugIns.SolidConstruction.Tools;

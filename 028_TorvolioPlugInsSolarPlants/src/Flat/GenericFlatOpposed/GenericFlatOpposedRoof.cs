@@ -126,8 +126,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			{
 				return;
 			}
-			// CopyTo is called without a deep copy.
-			source.CopyTo( this, false );
+			// CopyValuesTo is called without a deep copy.
+			source.CopyValuesTo( this, false );
 		}
 
 		/// <summary>
@@ -245,9 +245,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			return props.GetProfileFile( type );
 		}
 
-		internal override void CopyTo( Grid dest, bool deepCopy )
+		internal override void CopyValuesTo( Grid dest, bool deepCopy )
 		{
-			base.CopyTo( dest, deepCopy );
+			base.CopyValuesTo( dest, deepCopy );
 		}
 
 		#endregion protected/private methods

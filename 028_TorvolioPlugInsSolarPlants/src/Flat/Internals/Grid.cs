@@ -6,6 +6,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.PathFinding;
 using Torvolio.PrilaZo;
 
 

@@ -182,8 +182,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             if (source == this)
                 return;
 
-            // E shares the arrays and parentArea with this grid rather than copying them.
-            source.E(this, false);
+            // CopyValuesTo shares the arrays and parentArea with this grid rather than copying them.
+            source.CopyValuesTo(this, false);
         }
 
         #endregion
@@ -271,7 +271,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             fieldSizeY = sizeY;
         }
 
-        internal override void RebuildParent(object parent)
+        internal virtual void RebuildParent(object parent)
         {
             // A parent that is not a BaseSolarArea leaves parentArea null, and the field size
             // keeps its old value before Rebuild.
@@ -292,9 +292,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             this.Rebuild();
         }
 
-        internal override void E(Grid target, bool deep)
+        internal override void CopyValuesTo(Grid target, bool deep)
         {
-            base.E(target, deep);
+            base.CopyValuesTo(target, deep);
             (target as GridFlex).useCommonRowDistance = useCommonRowDistance;
             (target as GridFlex).theCommonRowDistance = theCommonRowDistance;
             (target as GridFlex).rowDistances = rowDistances;
@@ -644,7 +644,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         /// Returns the stored array itself, not a copy; it is null until RebuildGrid has built a
         /// grid.
         /// </summary>
-        internal override double[] GetRowDistances()
+        internal virtual double[] GetRowDistances()
         {
             return rowDistances;
         }

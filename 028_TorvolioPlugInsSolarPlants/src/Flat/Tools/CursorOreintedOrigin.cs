@@ -15,6 +15,7 @@ using Torvolio.PrilaZo.Collections;
 using Torvolio.CyVisu;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinEditors;
+using GridTools;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 {
@@ -99,7 +100,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 		/// Draws two arrows of length 2 along DirX and DirY from the tool position, each with its
 		/// axis marker.
 		/// </summary>
-		private Line3List CreateOrigin( EditOrientedOriginTool editTool, Vector3 offset )
+		private Line3List CreateOrigin( GridOriginTool editTool, Vector3 offset )
 		{
 			Line3List l = new Line3List( 10 );
 
@@ -169,7 +170,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 			}
 		}
 
-		private Line3List CreateRotationLines( EditOrientedOriginTool editTool, Vector3 offset )
+		private Line3List CreateRotationLines( GridOriginTool editTool, Vector3 offset )
 		{
 			// When the direction is unchanged, no rotation is drawn.
 			if ( Math.Abs( Vector3.DotProduct( editTool.DirXOld, editTool.DirX ) - 1.0 ) < 0.000001 )
@@ -213,7 +214,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 		/// <param name = "point">The adjusted point to use.</param>
 		public override void Draw( Graphics graphics, IViewMapGeo viewMap, Vector3 point )
 		{
-			EditOrientedOriginTool editTool = Tool as EditOrientedOriginTool;
+			GridOriginTool editTool = Tool as GridOriginTool;
 			if ( editTool != null )
 			{
 				Lines3D.Clear();
@@ -267,7 +268,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 			}
 		}
 
-		private static Line3List CreateSiteRect( EditOrientedOriginTool tool )
+		private static Line3List CreateSiteRect( GridOriginTool tool )
 		{
 			Line3List line3Rect = new Line3List();
 
@@ -328,7 +329,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 			{
 				return;
 			}
-			EditOrientedOriginTool editTool = Tool as EditOrientedOriginTool;
+			GridOriginTool editTool = Tool as GridOriginTool;
 			if ( editTool != null )
 			{
 				// A small offset along the plane normal lifts the lines slightly off the plane

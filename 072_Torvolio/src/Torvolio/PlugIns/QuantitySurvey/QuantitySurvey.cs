@@ -246,16 +246,16 @@ namespace Torvolio.PlugIns.QuantitySurvey
 		/// </summary>
 		public bool IsLicensed => true;
 
-		public int TrialDaysLeft => CyUtil.Licensing.LicenseHelper.TrialDaysLeft(activationKey);
+		public int TrialDaysLeft => Torvolio.PrilaZo.Licensing.LicenseHelper.TrialDaysLeft(activationKey);
 
-		public bool TrialExpired => CyUtil.Licensing.LicenseHelper.HasExpired(activationKey);
+		public bool TrialExpired => Torvolio.PrilaZo.Licensing.LicenseHelper.HasExpired(activationKey);
 
 		/// <summary>
 		/// Returns 1 if LicenseHelper accepts the file and 0 otherwise.
 		/// </summary>
 		public int ReadLicenseFile(string path)
 		{
-			return CyUtil.Licensing.LicenseHelper.AddLicense(path, licenseApplicationId) ? 1 : 0;
+			return Torvolio.PrilaZo.Licensing.LicenseHelper.AddLicense(path, licenseApplicationId) ? 1 : 0;
 		}
 		#endregion
 

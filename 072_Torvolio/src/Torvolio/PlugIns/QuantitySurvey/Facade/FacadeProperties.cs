@@ -430,28 +430,28 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 						// When openings are not disregarded, only openings larger than
 						// DisregardedOpeningSize are deducted; otherwise every opening is deducted
 						// whatever its size.
-						if (!PrintSelection.IsOpeningDisregarded) {
+						if (!QuantitySurvey.PrintSelection.IsOpeningDisregarded) {
 							openingswidth =
 								curWall.Children.OfType<BaseDoor>()
-									.Where(door => door.GetArea(BaseOpening.OpeningContourType.Outside) > PrintSelection.DisregardedOpeningSize)
+									.Where(door => door.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
 									.Sum(door => door.GetArea(BaseOpening.OpeningContourType.Outside));
 							openingswidth +=
 								curWall.Children.OfType<BaseWindow>()
-									.Where(window => window.GetArea(BaseOpening.OpeningContourType.Outside) > PrintSelection.DisregardedOpeningSize)
+									.Where(window => window.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
 									.Sum(window => window.GetArea(BaseOpening.OpeningContourType.Outside));
 							openingswidth +=
 								curWall.Children.OfType<BaseWindowConstruction>()
 									.Where(
 										windowConstruction =>
-											windowConstruction.GetArea(BaseOpening.OpeningContourType.Outside) > PrintSelection.DisregardedOpeningSize)
+											windowConstruction.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
 									.Sum(windowConstruction => windowConstruction.GetArea(BaseOpening.OpeningContourType.Outside));
 							openingswidth +=
 								curWall.Children.OfType<BaseCutOut>()
-									.Where(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outside) > PrintSelection.DisregardedOpeningSize)
+									.Where(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
 									.Sum(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outside));
 							openingswidth +=
 								curWall.Children.OfType<BaseHole>()
-									.Where(hole => hole.GetArea(BaseOpening.OpeningContourType.Outside) > PrintSelection.DisregardedOpeningSize)
+									.Where(hole => hole.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
 									.Sum(hole => hole.GetArea(BaseOpening.OpeningContourType.Outside));
 						}
 						else {
@@ -518,7 +518,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 							for (var j = 0; j < nPoly.Contours.Count; j++) {
 								var v2Pgon = j == 0
 									? new V2DPolygon(new Poly2(nPoly.Contours[0], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.FromProperties,
-										PrintSelection.FillColor), new Torvolio.CyGUI.Drawing.LineProperties(),
+										QuantitySurvey.PrintSelection.FillColor), new Torvolio.CyGUI.Drawing.LineProperties(),
 										V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.DoubleClickable)
 									: new V2DPolygon(new Poly2(nPoly.Contours[j], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.FromProperties,
 										Color.White), new Torvolio.CyGUI.Drawing.LineProperties(),
