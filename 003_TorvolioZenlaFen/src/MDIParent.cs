@@ -351,7 +351,7 @@ namespace Torvolio.ZenlaFen
          // Each catalog sub-folder is the default path registered for its file type, resolved
          // against the catalog root assigned just above.
          this.catalog.ObjectsDirectory = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.TexturesDirectory = IOManager.IORegistry[CyFileType.Texture].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.TexturesDirectory = IOManager.IORegistry[CyFileType.Image].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
          this.catalog.MaterialsDirectory = IOManager.IORegistry[CyFileType.Material].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
          this.catalog.Graphics2DDirectory = IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
          this.catalog.ObjectGroupsDirectory = IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);

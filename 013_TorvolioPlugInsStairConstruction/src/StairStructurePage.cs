@@ -176,8 +176,8 @@ namespace Torvolio.PlugIns.StairConstruction
                 // straight clears the flag on both sides.
                 props.HandrailLeft.WoodenHandrail = false;
                 props.HandrailRight.WoodenHandrail = false;
-                // The same combo entry maps to two stair types: the landing variant (Straight or
-                // WinderStraight) or the quarter-turning one.
+                // The same combo entry maps to two stair types: the landing variant (SolidLanding or
+                // WoodenLanding) or the staircase one.
                 if (this.landingStair)
                 {
                     props.StairType = eStairType.SolidLanding;

@@ -417,7 +417,7 @@ namespace Torvolio.PlugIns.SolarPlants
             SolarPartsListExportTask task = new SolarPartsListExportTask(handler, reportSettingsDialog, baseSolarData);
             if (reportSettingsDialog.ShowDialog((IWin32Window)Application.MDIParent) == DialogResult.OK)
             {
-                task.Write(ExportMode.WriteAll);
+                task.Write(ExportMode.Printer);
             }
         }
 
@@ -1166,7 +1166,7 @@ namespace Torvolio.PlugIns.SolarPlants
                         new WorkingPlane((view2dProps as BaseProperties).ObjectName));
                 (bview as BaseObject).Properties.Add(view2dProps);
 
-                Application.DocManager.NewCustomView(document, vmgr, bview, null, null);
+                Application.DocManager.NewCustomView(document, vmgr, bview, null);
                 // This assumes NewCustomView appends the new view at the end of document.Views.
                 // Any failure, including null arguments, is logged, and null is returned.
                 return document.Views[document.Views.Count - 1];

@@ -34,7 +34,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			: base(doc, foil, undoText, cursor, exclusiveMode, nPoints, arcType, true)
 		{
 
-			RestrictToWorkingPlane = false;
+			restrictToWorkingPlane = false;
 
             this.m_Filled2DProperties =
                 (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(BaseArc), 0);
@@ -80,7 +80,7 @@ namespace Torvolio.PlugIns.Graphics2D
 					Vector3 center = Points[0].MidPoint(Points[1]);
 					double radius = center.GetDistanceTo(Points[1]);
 					Arc3 arc = new Arc3(center, radius, radius, Points[1], Points[2], zAxis);
-					BaseArc circle = new BaseArc(document, m_DrawViewSpec, arc, m_Filled2DProperties, true);
+					BaseArc circle = new BaseArc(document, m_DrawViewSpec, arc, m_Filled2DProperties);
 					if(circle.IsViewSpecific)
 						document.InsertExclusively(circle, startViewMap,
 							this.undoText);
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.Graphics2D
 					// the radius.
 					double radius = Points[0].GetDistanceTo(Points[1]);
 					Arc3 arc = new Arc3(Points[0], radius, radius, Points[1], Points[2], zAxis);
-					BaseArc circle = new BaseArc(document, m_DrawViewSpec, arc, m_Filled2DProperties, true);
+					BaseArc circle = new BaseArc(document, m_DrawViewSpec, arc, m_Filled2DProperties);
 					if(circle.IsViewSpecific)
 						document.InsertExclusively(circle, startViewMap,
 							undoText);
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.Graphics2D
 						}
 						
 						
-						BaseArc circle = new BaseArc(document, m_DrawViewSpec, arc, m_Filled2DProperties, true);
+						BaseArc circle = new BaseArc(document, m_DrawViewSpec, arc, m_Filled2DProperties);
 						if(circle.IsViewSpecific)
 							document.InsertExclusively(circle, startViewMap,
 								undoText);

@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			Tool.ExclusiveMode exclusiveMode, int nPoints, CircleType circleType, bool bDiameter) 
 			: base(doc, foil, undoText, cursor, exclusiveMode, nPoints, circleType, bDiameter)
 		{
-			RestrictToWorkingPlane = false;
+			restrictToWorkingPlane = false;
 
 			// Snapping on objects is limited to the middle and nTile positions.
 			AdjustAtObjectFlags = (Tool.SnapOnObjectFlags)
@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 						Circle3 crcl3d = new Circle3(Points[0], radius, viewMan.Transform.ZAxis);
 
-                        BaseCircle newCircle = new BaseCircle(document, viewMan.PrefersViewSpecific, crcl3d, m_Filled2DProperties, true);
+                        BaseCircle newCircle = new BaseCircle(document, viewMan.PrefersViewSpecific, crcl3d, m_Filled2DProperties);
 
                         if (newCircle.IsViewSpecific)
 							document.InsertExclusively(newCircle, startViewMap,
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.Graphics2D
 						Circle3 crcl3d = new Circle3(center, radius, viewMan.Transform.ZAxis);
 
                         BaseCircle newCircle = 
-                            new BaseCircle(document, viewMan.PrefersViewSpecific, crcl3d, m_Filled2DProperties, true);
+                            new BaseCircle(document, viewMan.PrefersViewSpecific, crcl3d, m_Filled2DProperties);
 						if(newCircle.IsViewSpecific)
 							document.InsertExclusively(newCircle, startViewMap,
 								undoText);
@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.Graphics2D
 							radius, viewMan.Transform.ZAxis);
 
 						var newCircle = new BaseCircle(document, viewMan.PrefersViewSpecific, crcl3d,
-                            m_Filled2DProperties, true);
+                            m_Filled2DProperties);
 						if(newCircle.IsViewSpecific)
 							document.InsertExclusively(newCircle, startViewMap,
 								undoText);

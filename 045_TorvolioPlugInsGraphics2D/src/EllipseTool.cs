@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			Tool.ExclusiveMode exclusiveMode, int nPoints, EllipseType ellipseType, bool bDiameter) 
 			: base(doc, foil, undoText, cursor, exclusiveMode, nPoints, ellipseType, bDiameter)
 		{
-			RestrictToWorkingPlane = false;
+			restrictToWorkingPlane = false;
             
             m_Filled2DProperties = 
                 (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(BaseEllipse), 0);
@@ -78,7 +78,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 					Ellipse3 ellipse3d = new Ellipse3(Points[0], radiusX, radiusY, viewMan.Transform.ZAxis);
 
-					BaseEllipse baseEll = new BaseEllipse(document, viewMan.PrefersViewSpecific, ellipse3d, m_Filled2DProperties, true);
+					BaseEllipse baseEll = new BaseEllipse(document, viewMan.PrefersViewSpecific, ellipse3d, m_Filled2DProperties);
 
 					if(baseEll.IsViewSpecific)
 						document.InsertExclusively(baseEll, startViewMap,
@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 					Ellipse3 ellipse3d = new Ellipse3(Points[0].MidPoint(Points[1]), radiusX, radiusY, viewMan.Transform.ZAxis);
 
-                    BaseEllipse baseEll = new BaseEllipse(document, viewMan.PrefersViewSpecific, ellipse3d, m_Filled2DProperties, true);
+                    BaseEllipse baseEll = new BaseEllipse(document, viewMan.PrefersViewSpecific, ellipse3d, m_Filled2DProperties);
 
 					if(baseEll.IsViewSpecific)
 						document.InsertExclusively(baseEll, startViewMap,
@@ -132,7 +132,7 @@ namespace Torvolio.PlugIns.Graphics2D
 					
 					Ellipse3 ellipse3d = new Ellipse3(Points[0].MidPoint(Points[1]), radiusX, radiusY, viewMan.Transform.ZAxis, angle);
 
-                    BaseEllipse baseEll = new BaseEllipse(document, viewMan.PrefersViewSpecific, ellipse3d, m_Filled2DProperties, true);
+                    BaseEllipse baseEll = new BaseEllipse(document, viewMan.PrefersViewSpecific, ellipse3d, m_Filled2DProperties);
 
 					if(baseEll.IsViewSpecific)
 						document.InsertExclusively(baseEll, startViewMap,

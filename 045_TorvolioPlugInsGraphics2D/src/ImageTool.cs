@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.Graphics2D
             }
             this.imageProps.Height = xLength;
             this.imageProps.Width = yLength;
-            BaseImage image = new BaseImage(document, viewSpecific, p1, p2, p3, p4, this.imageProps, true);
+            BaseImage image = new BaseImage(document, viewSpecific, p1, p2, p3, p4, this.imageProps);
             return image;
         }
     }

@@ -22,12 +22,12 @@ public class LineTool : ToolTwoPoints
 	}
 
 	public LineTool(Document doc, BFoil foil)
-		: base(doc, foil, ResourceHelper.GetString("strLine"))
+		: base(doc, foil, ResourceHelper.GetString("strLine"), null, ExclusiveMode.Exclusive)
 	{
 		restrictToWorkingPlane = false;
 		// Reuse the application's shared line properties so that settings made in the page apply
 		// to new lines; a fresh set is created only when none is registered.
-		lineProperties = (Line2DProperties)(object)Application.BaseProps.FindBaseProperties(typeof(BaseLine));
+		lineProperties = (Line2DProperties)(object)Application.BaseProps.FindBaseProperties(typeof(BaseLine), 0);
 		if (lineProperties == null)
 		{
 			lineProperties = new Line2DProperties(typeof(BaseLine));
@@ -50,7 +50,7 @@ public class LineTool : ToolTwoPoints
 
 	private void CreateLine()
 	{
-		UpdateAllViews();
+		UpdateAllViews(ViewUpdateReason.ChangeInView);
 		bool flag = false;
 		// Only a 2D view manager can ask for view-specific lines; any other view gives a normal
 		// line.
@@ -59,7 +59,7 @@ public class LineTool : ToolTwoPoints
 		{
 			flag = viewMan.PrefersViewSpecific;
 		}
-		BaseLine baseLine = new BaseLine(document, flag, StartPoint, CurrentPoint, lineProperties, doNotTransform: true);
+		BaseLine baseLine = new BaseLine(document, flag, StartPoint, CurrentPoint, lineProperties);
 		// A view-specific line is inserted only into the view where drawing started; other lines
 		// go to the current foil.
 		if (((BaseObject)baseLine).IsViewSpecific)

@@ -40,12 +40,12 @@ namespace Torvolio.PlugIns.Graphics2D
       if (base.TransferPoint(point) == Tool.Result.Exit)
       {
         this.InsertParallelLine();
-        this.optionsControl = (Control) null;
+        this.optionsControl = (ToolOptionsControl) null;
         // Resetting the count makes the next click start a new line while the tool stays active.
         this.count = 0;
       }
       else if (this.count == 1)
-        this.optionsControl = (Control) new DistanceOptionsControl((Tool) this);
+        this.optionsControl = (ToolOptionsControl) new DistanceOptionsControl((Tool) this);
       // Continue is always returned, so this tool never ends itself through a click.
       return Tool.Result.GoOn;
     }
@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.Graphics2D
       // The last preview line is inserted as is, so the insert relies on the preview having been
       // computed for the final cursor position.
       Line3 line3 = viewMan.ViewManCtoWC(new Line3(this.parallelLine));
-      BaseLine pObjToInsert = new BaseLine(this.document, viewMan.PrefersViewSpecific, line3.p1, line3.p2, this.properties, true);
+      BaseLine pObjToInsert = new BaseLine(this.document, viewMan.PrefersViewSpecific, line3.p1, line3.p2, this.properties);
       if (pObjToInsert.IsViewSpecific)
         this.document.InsertExclusively((BaseObject) pObjToInsert, this.startViewMap, this.undoText);
       else

@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.Graphics2D
       ViewMan2D viewMan = this.startViewMap.ViewMan as ViewMan2D;
       if (viewMan != null)
         PreferVS = viewMan.PrefersViewSpecific;
-      BasePoint pObjToInsert = new BasePoint(this.document, PreferVS, new Torvolio.CyMath.Vector3(this.CurrentPoint), this.properties, true);
+      BasePoint pObjToInsert = new BasePoint(this.document, PreferVS, new Torvolio.CyMath.Vector3(this.CurrentPoint), this.properties);
       if (pObjToInsert.IsViewSpecific)
         this.document.InsertExclusively((BaseObject) pObjToInsert, this.startViewMap, this.undoText);
       else

@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				if (Poly.Points.Count > 2 && Poly.Points[0].NearEqual(Poly.Points[Poly.PointCount - 1]))
 					Poly.Closed = true;
 			}
-			BasePoly basePoly = new BasePoly(document, preferViewSpecific, Poly, filledProps, true, true);
+			BasePoly basePoly = new BasePoly(document, preferViewSpecific, Poly, filledProps);
 			// View-specific polygons go only into the start view. All others go into the tool's
 			// foil.
 			if (basePoly.IsViewSpecific)

@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.Graphics2D
       if (result == Tool.Result.Exit)
       {
         this.InsertParallelPoly();
-        this.optionsControl = (Control) null;
+        this.optionsControl = (ToolOptionsControl) null;
         // Points are cleared after inserting so the next click starts a fresh polyline rather than
         // extending the inserted one.
         this.Poly.Points.Clear();
@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.Graphics2D
       if (result == Tool.Result.Exit)
       {
         this.InsertParallelPoly();
-        this.optionsControl = (Control) null;
+        this.optionsControl = (ToolOptionsControl) null;
         // Unlike the key and click paths, the points are not cleared here.
         result = Tool.Result.GoOn;
       }
@@ -85,12 +85,12 @@ namespace Torvolio.PlugIns.Graphics2D
       if (result == Tool.Result.Exit)
       {
         this.InsertParallelPoly();
-        this.optionsControl = (Control) null;
+        this.optionsControl = (ToolOptionsControl) null;
         this.Poly.Points.Clear();
         result = Tool.Result.GoOn;
       }
       else if (this.Count == 1)
-        this.optionsControl = (Control) new DistanceOptionsControl((Tool) this);
+        this.optionsControl = (ToolOptionsControl) new DistanceOptionsControl((Tool) this);
       return result;
     }
 
@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.Graphics2D
       // The offset is done in view coordinates and converted back to world coordinates only for
       // the inserted object.
       Poly3 points = viewMan.ViewManCtoWC(new Poly3(this.parallelPoly));
-      BasePoly pObjToInsert = new BasePoly(this.document, viewMan.PrefersViewSpecific, points, this.properties, false, true);
+      BasePoly pObjToInsert = new BasePoly(this.document, viewMan.PrefersViewSpecific, points, this.properties);
       if (pObjToInsert.IsViewSpecific)
         this.document.InsertExclusively((BaseObject) pObjToInsert, this.startViewMap, this.undoText);
       else

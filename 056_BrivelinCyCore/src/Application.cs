@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.ComponentModel;
 using System.Collections;
@@ -1047,6 +1048,33 @@ namespace Torvolio.CyCore
 				throw new BaseArgumentException("Message_IsAlreadyRegistered", "toolType");
 			}
 			_optionsControlTools.Add(toolType, localizedName);
+		}
+
+		private static readonly List<EditToolsData> _editToolsData = new List<EditToolsData>();
+
+		/// <summary>
+		/// The registered edit tools, in the order of registration.
+		/// </summary>
+		public static IList<EditToolsData> EditToolsDataList
+		{
+			get { return _editToolsData.AsReadOnly(); }
+		}
+
+		/// <summary>
+		/// Registers an edit tool: the views offer it in their context menu for a single selected
+		/// object that its type filter matches.
+		/// </summary>
+		/// <exception cref="BaseArgumentNullException">toolsData is a null reference</exception>
+		public static void RegisterEditToolsData(EditToolsData toolsData)
+		{
+			if (toolsData == null)
+			{
+				throw new BaseArgumentNullException("toolsData");
+			}
+			if (!_editToolsData.Contains(toolsData))
+			{
+				_editToolsData.Add(toolsData);
+			}
 		}
 
 		/// <summary>

@@ -48,6 +48,24 @@ namespace Torvolio.CyCore
         // the drag threshold
         protected const double dragThreshold = 3d;
 
+        /// <summary>
+        /// The menu ID an edit tool's click handler gets when it is started from a view's context
+        /// menu (the selected object is the one to edit).
+        /// </summary>
+        public static readonly Guid EditToolContextMenuID = new Guid("5d0c2a4e-8b7f-4c61-9a53-1e2f6b8d4c07");
+
+        /// <summary>
+        /// The menu ID a tool's click handler gets when it is started by its key in
+        /// <see cref="RegisteredShortcuts"/>.
+        /// </summary>
+        public static readonly Guid RegisteredShortcutMenuID = new Guid("a3e81f60-2c4d-4b9e-8f17-6d5b0c9e2a31");
+
+        /// <summary>
+        /// Keys that start a tool in a view while no tool runs.
+        /// </summary>
+        public static readonly Dictionary<System.Windows.Forms.Keys, Torvolio.CyCore.PlugIn.ToolsData> RegisteredShortcuts =
+            new Dictionary<System.Windows.Forms.Keys, Torvolio.CyCore.PlugIn.ToolsData>();
+
         #endregion
 
         #region Constructors
@@ -524,7 +542,11 @@ namespace Torvolio.CyCore
                 // Keys that the view does not handle go to the tool stack, even when it is empty.
                 default:
                 {
-                    ToolStack.OnKeyDown(sender, e, this);
+                    Torvolio.CyCore.PlugIn.ToolsData shortcutTool;
+                    if (ToolStack.IsEmpty && e.Modifiers == Keys.None && RegisteredShortcuts.TryGetValue(keyData, out shortcutTool) && shortcutTool.ToolClickHandler != null)
+                        shortcutTool.ToolClickHandler(view, RegisteredShortcutMenuID);
+                    else
+                        ToolStack.OnKeyDown(sender, e, this);
                 }
                 break;
             }        
@@ -742,6 +764,15 @@ namespace Torvolio.CyCore
 
 
                     contextMenu.MenuItems.Add("-");
+
+                    // The registered edit tools for this kind of object.
+                    foreach (Torvolio.CyCore.PlugIn.EditToolsData editTool in Application.EditToolsDataList)
+                    {
+                        if (editTool.ToolClickHandler == null || !editTool.IsOfferedFor(obj, this))
+                            continue;
+                        Torvolio.CyCore.PlugIn.EditToolsData clicked = editTool;
+                        contextMenu.MenuItems.Add(editTool.ToolName, (s, args) => clicked.ToolClickHandler(view, EditToolContextMenuID));
+                    }
 
                     ICustomTaskProvider taskProvider = obj as ICustomTaskProvider;
                     if (taskProvider != null)

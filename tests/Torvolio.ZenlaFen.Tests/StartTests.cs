@@ -88,7 +88,8 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Null(SplashScreen.SplashForm);
 
                 List<Control> controls = AllControls(window).ToList();
-                Assert.True(window.Visible && window.IsMdiContainer);
+                Assert.True(window.IsMdiContainer);
+                Assert.True(window.Visible);
 
                 UltraToolbarsManager toolbars = controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 Assert.True(toolbars.Toolbars.Exists("MainMenubar"));

@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         {
             var partsListProps = Props as PartsListExportProps;
             if (partsListProps == null)
-                return ExportError.OwnerNotPresent;
+                return ExportError.NoData;
 
             List<PlantPartsList> exportPLants = new List<PlantPartsList>();
 
@@ -154,10 +154,10 @@ namespace Torvolio.PlugIns.SolarPlants.Export
 
             // The file prompt only comes up for report export with SelectExportFile on. Cancelling
             // it aborts the whole export.
-            if ((exportMode == ExportMode.ExportReport) &&
+            if ((exportMode == ExportMode.Printer) &&
                 partsListProps.SelectExportFile &&
                 !GetExportFile())
-                return ExportError.Abort;
+                return ExportError.UserAborted;
 
             return base.Write(exportMode);
         }

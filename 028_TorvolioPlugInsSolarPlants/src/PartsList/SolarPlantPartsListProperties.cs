@@ -284,6 +284,23 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         #endregion // BASICS
 
         /// <summary>
+        /// Adds the page showing the parts list of the plant (under the parent page node when there is one).
+        /// </summary>
+        public bool AddDialogPages(CyDialogPageArgs args)
+        {
+            if (args == null)
+                return false;
+
+            PartsListPropertiesPage page = new PartsListPropertiesPage();
+            page.SetDataReference(this);
+            if (args.ParentPageNode != null)
+                args.ParentPageNode.PageNodes.Add(page);
+            else
+                args.PageContainer.PageNodes.Add(page);
+            return true;
+        }
+
+        /// <summary>
         /// Perform the copying of all basic (non-derived) values.
         /// </summary>
         /// <param name="destination">Destination object.</param>

@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 Poly2 arrowPoly = BaseArrow.GetArrowPoly2D(arrowProps, startPoint, endPoint, null);
 
                 this.Lines3D.Clear();
-                this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(new Poly3(arrowPoly)));
+                this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(new Torvolio.CyMath.Geo3D.Poly3(arrowPoly)));
 
                 // The preview lines are already in world coordinates, so the cursor position
                 // passed to the base is an empty vector.

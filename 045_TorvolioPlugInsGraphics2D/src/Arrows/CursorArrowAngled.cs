@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 if (arrowPoly != null)
                 {
                     this.Lines3D.Clear();
-                    this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(new Poly3(arrowPoly)));
+                    this.Lines3DAddPoly(viewMap2D.ViewMan2D.ViewManCtoWC(new Torvolio.CyMath.Geo3D.Poly3(arrowPoly)));
                 }
 
                 base.Draw(graphics, viewMap, new Vector3());

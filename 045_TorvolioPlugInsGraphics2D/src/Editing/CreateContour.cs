@@ -325,7 +325,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
             if (srcObject == null || srcObject.Foil == null) return null;
             if (foil == null || foil != srcObject.Foil) return null;
 
-            ObjectTypeFilter filter = new ObjectTypeFilter();
+            ObjectDetectionArgs filter = new ObjectDetectionArgs();
             foreach (Type t in SupportedObjectTypes) filter.IncludeTypes.Add(t);
 
             BaseObjectCollList rawPath = new BaseObjectCollList();
@@ -657,7 +657,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				// Arc and polygon sources pass on their filled properties. A line source falls
 				// back to the default polygon properties.
 				Filled2DProperties props2D = CalcProps2D ();
-                BasePoly area = new BasePoly(document, srcObject.IsViewSpecific, contourGcsPoints, props2D, false, true);
+                BasePoly area = new BasePoly(document, srcObject.IsViewSpecific, contourGcsPoints, props2D);
 				// A view-specific source gives a contour that lives only in the current view.
 				// Otherwise it goes onto the foil.
 				if (srcObject.IsViewSpecific) document.InsertExclusively (area, currentViewMap, undoText); 

@@ -290,7 +290,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
               BasePoly bp = new BasePoly(
                  document,
                  sourceObject.IsViewSpecific,
-                 viewMan.ViewManCtoWC(new Poly3(polyGeoCopy)),
+                 viewMan.ViewManCtoWC(new Torvolio.CyMath.Geo3D.Poly3(polyGeoCopy)),
                  poly.Props2D);
 
               if (sourceObject.IsViewSpecific)

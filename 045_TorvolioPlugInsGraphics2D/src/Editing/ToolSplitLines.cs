@@ -42,8 +42,8 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 		public ToolSplitLines(Document doc, BFoil foil, BaseObject sourceObject)
 			: base(doc, foil, null, null, ExclusiveMode.Exclusive)
 		{
-			RestrictToWorkingPlane = false;
-			RestrictToStartViewMap = true;
+			restrictToWorkingPlane = false;
+			restrictToStartViewMap = true;
 
 
 			viewMan = startViewMap.ViewMan as ViewMan2D;

@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
       if (state == 0) //Clipping line selection
       {
         // Only a curve snap can serve as cutting edge; any other snap clears the preview edge.
-        if (snapInfo != null && snapInfo.Count > 0 && snapInfo[0].Type == SnapType.Line)
+        if (snapInfo != null && snapInfo.Count > 0 && snapInfo[0].Type == SnapData.SnapType.Line)
         {
           trimLinesCursor.ClipLine = snapInfo[0].SnapLine;
         }
@@ -615,7 +615,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
           document.DocUndoManager.AddElement(poly);
           document.ViewManRemove(poly, false);
-          poly.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(new Poly3(newPolysWhileTrimming[0])));
+          poly.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(new Torvolio.CyMath.Geo3D.Poly3(newPolysWhileTrimming[0])));
           document.ViewManInsert(poly, false);
 
           document.DocUndoManager.CloseEntry();
@@ -628,7 +628,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
             {
               BasePoly bp =
                 (BasePoly)poly.Clone();
-              bp.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(new Poly3(newPolysWhileTrimming[i])));
+              bp.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(new Torvolio.CyMath.Geo3D.Poly3(newPolysWhileTrimming[i])));
 
               document.Insert(bp, this.foil, Document.UndoMode.CreateItem);
             }

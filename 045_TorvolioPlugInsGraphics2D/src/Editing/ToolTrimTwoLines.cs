@@ -54,8 +54,8 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 		public ToolTrimTwoLines(Document doc, BFoil foil, BaseObject sourceObject)
 			: base(doc, foil, null, null, ExclusiveMode.Exclusive)
 		{
-			RestrictToWorkingPlane = false;
-			RestrictToStartViewMap = true;
+			restrictToWorkingPlane = false;
+			restrictToStartViewMap = true;
 
 			// All geometry is worked in 2D view-manager coordinates, so a non-2D view is refused
 			// here rather than failing later.

@@ -12,10 +12,10 @@ namespace Torvolio.CyCore.Graphics2D
 	/// bottom left, counterclockwise), framed by its line.
 	/// </summary>
 	[Serializable]
-	public class BaseImage : BasePoly
+	public class BaseImage : BaseRect
 	{
 		public BaseImage(Document doc, bool viewSpecific, Vector3 p1, Vector3 p2, Vector3 p3, Vector3 p4, Image2DProperties properties)
-			: base(doc, viewSpecific, BaseRect.Corners(p1, p2, p3, p4), properties)
+			: base(doc, viewSpecific, p1, p2, p3, p4, properties)
 		{
 		}
 

@@ -32,6 +32,21 @@ namespace Torvolio.CyCore.Tools
 			get { return this.ignoreObjects; }
 		}
 
+		/// <summary>
+		/// Whether the nearest place found lies on an object (not on a dynamic reference line or
+		/// a plane).
+		/// </summary>
+		public bool SnappedOnObject
+		{
+			get
+			{
+				if (this.Count == 0)
+					return false;
+				SnapData.SnapType type = this[0].Type;
+				return type != SnapData.SnapType.DynamicReferenceLine && type != SnapData.SnapType.Plane;
+			}
+		}
+
 		public new int Add(SnapData snapData)
 		{
 			base.Add(snapData);

@@ -43,6 +43,14 @@ namespace Torvolio.CyCore.Tools
 			get { return this.poly; }
 		}
 
+		/// <summary>
+		/// Sets the tool's standard cursor: the cross wire only, or with the rubber line to the last point.
+		/// </summary>
+		public virtual void CreateDefaultCursor(bool crossWireOnly)
+		{
+			this.cursor = new CursorStandard(this, crossWireOnly ? CursorStandard.CursorType.CrossWire : CursorStandard.CursorType.RubberLine);
+		}
+
 		public PolyType Type
 		{
 			get { return this.polyType; }

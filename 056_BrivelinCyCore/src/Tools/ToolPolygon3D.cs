@@ -49,7 +49,7 @@ namespace Torvolio.CyCore.Tools
 		/// Sets the tool's cursor to a cross wire with a rubber line from the last point; with
 		/// <paramref name="crossWireOnly"/> no rubber line is drawn.
 		/// </summary>
-		public virtual void CreateDefaultCursor(bool crossWireOnly)
+		public override void CreateDefaultCursor(bool crossWireOnly)
 		{
 			this.cursor = new CursorStandard(this, crossWireOnly ? CursorStandard.CursorType.CrossWire : CursorStandard.CursorType.RubberLine);
 		}

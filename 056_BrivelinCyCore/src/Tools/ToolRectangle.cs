@@ -50,6 +50,14 @@ namespace Torvolio.CyCore.Tools
 			get { return this.points.Count; }
 		}
 
+		/// <summary>
+		/// Sets the tool's standard cursor: the cross wire only, or with the rectangle to the last point.
+		/// </summary>
+		public virtual void CreateDefaultCursor(bool crossWireOnly)
+		{
+			this.cursor = new CursorStandard(this, crossWireOnly ? CursorStandard.CursorType.CrossWire : CursorStandard.CursorType.Rectangle);
+		}
+
 		public RectType Type
 		{
 			get { return this.rectType; }

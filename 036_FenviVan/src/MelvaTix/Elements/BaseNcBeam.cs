@@ -202,7 +202,7 @@ namespace FenviVan.MelvaTix.Elements
       {
         return true;
       }
-      if( FlagSet.AnyFlagsSet( modification, Modifications.Stretch | Modifications.Rotate | Modifications.Extend ) )
+      if( FlagSet.AnyFlagsSet( modification, Modifications.Stretch | Modifications.Rotate | Modifications.Resize ) )
       {
         return true;
       }

@@ -29,13 +29,13 @@ namespace FenviVan.MelvaTix.IxreTia
             RoofEdgeListData props = this.Props as RoofEdgeListData;
             if (props == null)
             {
-                return ExportError.NULL_REPORT;
+                return ExportError.NoData;
             }
             RoofEdgeListElements elements = new RoofEdgeListElements(props.RoofCollection);
             this.genericExportList = elements.GetRoofEdgeList();
-            if ((exportMode == ExportMode.FITTED) && !this.GetExportFile())
+            if ((exportMode == ExportMode.Printer) && !this.GetExportFile())
             {
-                return ExportError.FILE_NOT_AVAILABLE;
+                return ExportError.PrintErrorExportFile;
             }
             return base.Write(exportMode);
         }

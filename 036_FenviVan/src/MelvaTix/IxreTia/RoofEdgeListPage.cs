@@ -83,23 +83,23 @@ namespace FenviVan.MelvaTix.IxreTia
             // if the dialog data is updated from the gui return
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
             // check dialog type
             if (!(this.Data is IxreTia.WoodenPartListData))
             {
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             UpdateDialogDataResult result;
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.DialogData;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
                 updatingDialogData = true;
-                result = UpdateDialogDataResult.GUI;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             updatingDialogData = false;
 

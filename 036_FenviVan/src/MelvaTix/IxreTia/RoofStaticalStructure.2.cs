@@ -59,11 +59,11 @@ namespace FenviVan.MelvaTix.IxreTia
                             {
                                 if (res.z > 0.001)
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.End, purlin, 0, rectEdge, ref zChanged);
+                                    SplitAxleOnCrease(eRefPageTyp.eBack, purlin, 0, rectEdge, ref zChanged);
                                 }
                                 else
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.Begin, purlin, 0, rectEdge, ref zChanged);
+                                    SplitAxleOnCrease(eRefPageTyp.eFront, purlin, 0, rectEdge, ref zChanged);
                                 }
                             }
                         }
@@ -85,11 +85,11 @@ namespace FenviVan.MelvaTix.IxreTia
                             {
                                 if (res.z > 0.001)
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.Begin, purlin, 1, rectEdge, ref zChanged);
+                                    SplitAxleOnCrease(eRefPageTyp.eFront, purlin, 1, rectEdge, ref zChanged);
                                 }
                                 else
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.End, purlin, 1, rectEdge, ref zChanged);
+                                    SplitAxleOnCrease(eRefPageTyp.eBack, purlin, 1, rectEdge, ref zChanged);
                                 }
                             }
                         }
@@ -340,7 +340,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         NcNode node =
                             new NcTree().Root.CreateBeamNode(true,
                                 ResourceHelper.GetString("strRafter"),
-                                mat2, eAxisPosture.VERTICAL_SIDE, beamAxis.Dir.Length, width,
+                                mat2, eAxisPosture.eTopMiddle, beamAxis.Dir.Length, width,
                                 height, 1);
                         if (node != null)
                         {
@@ -456,7 +456,7 @@ namespace FenviVan.MelvaTix.IxreTia
             try
             {
                 Crease creaseData = crease.CreaseProperties.Data;
-                creaseData.RafterRidgeType = eRafterRidgeType.Tan;
+                creaseData.RafterRidgeType = eRafterRidgeType.eLapJoint;
 
                 var mat = Matrix34.Invert(creaseData.GetMatrix());
                 var dir = creaseData.CreaseReference.SweepVector.Normalized();

@@ -62,7 +62,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   if (a.GetRafterHeadPlaneDirs(out xAxis , out zAxis , out yAxis))
                      {
                      cutorg = 0;
-                     if (a.Rafter.CutType1 == Torvolio.CaltaRa.Elements.Roof.eRafterCutType.double_parallel_to_plumb)
+                     if (a.Rafter.CutType1 == Torvolio.CaltaRa.Elements.Roof.eRafterCutType.eVertical)
                         {
                         cutorg = 0;
                         }
@@ -192,7 +192,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   Vector3 dir = new Vector3(b.P2 - (Vector3) b);
                   double ridgeCutProjection = a.ParentSection.RafterRidgeCutProjection;
 
-                  if (a.RafterRidgeType == eRafterRidgeType.flat_vertical)
+                  if (a.RafterRidgeType == eRafterRidgeType.eVertial)
                      {
                      // The flat vertical ridge cut uses a vertical plane through the edge start;
                      // its normal is the edge direction turned 90 degrees in plan, e.g. edge
@@ -202,7 +202,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                      CutBeamsAtEdge(b , c , p , null , ridgeCutProjection , d);
                      }
-                  else if (a.RafterRidgeType == eRafterRidgeType.aligned)
+                  else if (a.RafterRidgeType == eRafterRidgeType.eLapJoint)
                      {
                      CutAlignedHipBeamsAtEdge(a , b , c , d);
                      }
@@ -251,7 +251,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                         default:
                            {
-                           NcPage page = new NcPage(parent , eRefPageTyp.LOWER_EDGE , true);
+                           NcPage page = new NcPage(parent , eRefPageTyp.eBottom , true);
 
                            Vector3 boardernormal = parent.Matrix.MultNormalNotNormalize(new Vector3(1.0 , 0.0 , 0.0));
                            Vector3 beamnormal = ((NcNode) c[0]).Matrix.MultNormalNotNormalize(new Vector3(1.0 , 0.0 , 0.0));

@@ -223,7 +223,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     bool isUpwardTiePiece = false;
                     // Only sections whose parent is a wall dormer produce upward tie pieces.
                     if ((cache2.mSec1 != null) && (cache2.mSec1.Parent is BaseDormer) &&
-                        (((BaseDormer)cache2.mSec1.Parent).DormerProperties.Typ == eDormerTypes.Wall))
+                        (((BaseDormer)cache2.mSec1.Parent).DormerProperties.Typ == eDormerTypes.Shed))
                     {
                         isUpwardTiePiece = true;
                     }
@@ -754,7 +754,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     // side is -0.5 or 0.5, which picks the left or right face of this beam, at
                     // half its width.
                     PlanePN cutPlane = new PlanePN( page.GetPlaneXZ( side * page.sizeY));
-                    NcPage clippingPage = new NcPage( clippingNode, eRefPageTyp.Rib, true);
+                    NcPage clippingPage = new NcPage( clippingNode, eRefPageTyp.eCenter, true);
 
                     // assume widht of two edges
                     RayXYZ left = new RayXYZ( clippingPage.GetRay( -0.5 * clippingPage.sizeY, 0.0));
@@ -832,7 +832,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 p2 = temp;
             }
 
-            NcPage page = new NcPage( node, eRefPageTyp.Rib, true);
+            NcPage page = new NcPage( node, eRefPageTyp.eCenter, true);
             if ( !TieGetCuttingPlane( p1, p2, crsEdge1, -0.5, page, ref plane1))
             {
                 // Fallback: a vertical plane through the middle of the trimmer edge, with its

@@ -158,7 +158,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					// An empty outline or no contours gives an empty list rather than a clip.
 					if(poly2.PointCount >0 && timbers.Count>0)
 					{
-						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpNonZero, new Poly2Ex(poly2), timbers);
+						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, new Poly2Ex(poly2), timbers);
 						if(null!=temp)
 							retVal.AddRange(temp);
 					}

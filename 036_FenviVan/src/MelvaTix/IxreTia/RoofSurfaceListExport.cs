@@ -29,13 +29,13 @@ namespace FenviVan.MelvaTix.IxreTia
             RoofSurfaceListData props = this.Props as RoofSurfaceListData;
             if (props == null)
             {
-                return ExportError.NULL_REPORT;
+                return ExportError.NoData;
             }
             RoofSurfaceListElements elements = new RoofSurfaceListElements(props.RoofCollection);
             this.genericExportList = elements.GetRoofSurfaceList();
-            if ((exportMode == ExportMode.FITTED) && !this.GetExportFile())
+            if ((exportMode == ExportMode.Printer) && !this.GetExportFile())
             {
-                return ExportError.FILE_NOT_AVAILABLE;
+                return ExportError.PrintErrorExportFile;
             }
             return base.Write(exportMode);
         }

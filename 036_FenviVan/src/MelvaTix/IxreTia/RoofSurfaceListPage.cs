@@ -91,8 +91,8 @@ namespace FenviVan.MelvaTix.IxreTia
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			// This guards against a nested update while one is running.
-			if (updatingDialogData) return UpdateDialogDataResult.UpdatingNotSuccessful;
-			if (!(Data is RoofSurfaceListData)) return UpdateDialogDataResult.DataOrSelectionNull;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (!(Data is RoofSurfaceListData)) return UpdateDialogDataResult.DataTypeInvalid;
 
 			UpdateDialogDataResult res;
 			// The flag is cleared before every return below, so the page keeps no update state.
@@ -100,11 +100,11 @@ namespace FenviVan.MelvaTix.IxreTia
 			if (!updateDialogData)
 			{
 				updatingDialogData = true;
-				res = UpdateDialogDataResult.UpdatingNecessary;
+				res = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
-				res = UpdateDialogDataResult.UpdatingDone;
+				res = UpdateDialogDataResult.DataValidated;
 			}
 			updatingDialogData = false;
 

@@ -200,7 +200,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			{
 				// For a barge crease the stored height is kept; all other types take the height
 				// above the wall.
-				if (crease.Typ != eCreaseTyp.eBarge)
+				if (crease.Typ != eCreaseTyp.Shed)
 				{
 					crease.Height = crease.GetHeightAboutWall();
 				}
@@ -278,7 +278,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					{
 						return crease;
 					}
-					else if(result == Line2.IntersectLineResult.eStart || result == Line2.IntersectLineResult.eEnd)
+					else if(result == Line2.IntersectLineResult.SegmentsIntersect || result == Line2.IntersectLineResult.SegmentsIntersect)
 					{
 						return crease;
 					}
@@ -557,9 +557,9 @@ namespace FenviVan.MelvaTix.IxreTia
 
 				oppoCrease = this.OppoSection.LastCrease;
 				TemplatePurlin rp = this.RidgePurlin;
-				if(rp.LocationType == ePurlinLocationType.eInferior)
+				if(rp.LocationType == ePurlinLocationType.eVertical)
 				{
-					if(rp.Alignment == ePurlinAlignment.eCentred)
+					if(rp.Alignment == ePurlinAlignment.eMiddle)
 					{
 						rp.GroundDist = thisCrease.LayerDistance + thisCrease.SectionWidth - rp.Size.x / 2;
 						thisCrease.GetSuppHeight(rp);
@@ -740,7 +740,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				TemplatePurlin rp = this.RidgePurlin;
 				
 				double angle = cs.Pitch;
-				if (rp.LocationType == ePurlinLocationType.eInferior)
+				if (rp.LocationType == ePurlinLocationType.eVertical)
 				{
 					return cs.GetHeightAboutWall();
 				}

@@ -327,23 +327,23 @@ namespace FenviVan.MelvaTix.IxreTia
 			// Guards against a re-entrant call while an update is already running.
 			if(updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoAction;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			if(!(this.Data is WoodenPartListData))
 			{
-				return UpdateDialogDataResult.UpdateFail;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
 			UpdateDialogDataResult result;
 			if(!updateDialogData)
 			{
 				updatingDialogData = true;
-				result = UpdateDialogDataResult.UpdateSucceedContinue;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
-				result = UpdateDialogDataResult.UpdateSucceed;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			// The flag is cleared on both paths, so a later call is never blocked.
 			updatingDialogData = false;

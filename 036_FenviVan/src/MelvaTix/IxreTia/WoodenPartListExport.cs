@@ -36,7 +36,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             WoodenPartListData data = this.Props as WoodenPartListData;
             if (data == null)
-                return ExportError.UnknownType;
+                return ExportError.AppError;
 
             WoodenPartListInfo info = new WoodenPartListInfo(withPanels, data.RoofCollection, data.RestCollection);
             List<IxreTia.WoodenListStory> tree = info.GetWoodenPartList(data.SelectedTimbers);
@@ -45,18 +45,18 @@ namespace FenviVan.MelvaTix.IxreTia
             // produced solids.
             if (tree == null || tree.Count <= 0)
             {
-                return ExportError.NothingToExport;
+                return ExportError.NoData;
             }
 
             genericExportList = tree;
 
             // Only the item-list mode asks for an export file. Without one, the export ends with
             // NothingToExport.
-            if (exportMode == ExportMode.ITEM_LIST)
+            if (exportMode == ExportMode.Printer)
             {
                 if (!GetExportFile())
                 {
-                    return ExportError.NothingToExport;
+                    return ExportError.NoData;
                 }
             }
 

@@ -77,7 +77,7 @@ namespace FenviVan.MelvaTix.Tools
               foil,
               undoText,
               cursor,
-              Tool.ExclusiveMode.ExclusiveCooperative)
+              Tool.ExclusiveMode.Nestable)
 
         {
             // A null list leaves selObjTypeList null, which SnapBeamComponents reads as "accept
@@ -95,7 +95,7 @@ namespace FenviVan.MelvaTix.Tools
             }
             // Set after the base constructor so these values replace whatever the base class
             // assigned.
-            this.flags = Tool.ToolFlags.AllowInDraw;
+            this.flags = Tool.ToolFlags.DoneByEnter;
             this.restrictToWorkingPlane = false;
         }
 
@@ -630,7 +630,7 @@ namespace FenviVan.MelvaTix.Tools
         public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
         {
             // Views are redrawn before the base handles the release.
-            UpdateAllViews(ViewUpdateReason.Control);
+            UpdateAllViews(ViewUpdateReason.InvalidateView);
             return base.OnMouseUp(sender, e, viewMap, contextMenu); 
         
         
@@ -650,7 +650,7 @@ namespace FenviVan.MelvaTix.Tools
            // Post data to parent 
            this.ResultingObject = this;
 
-           return Tool.Result.DATA;
+           return Tool.Result.Object;
        }
        #endregion  
         

@@ -235,14 +235,14 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 LineStyle.Solid, 1, boundaryColor);
 
             HatchFillProperties polyFillProps = new HatchFillProperties(
-                FillStyle.HS_FDIAGONAL, boundaryColor);
+                FillStyle.Hatch, boundaryColor);
 
             // The dashed, hatched outline is the wind zone rectangle taken straight from the local
             // system points.
             polyProps.LineColor = boundaryColor;
             polyProps.PenStyle = PenStyle.Dash;
             view.AddPoly(
-                poly, 10, Filled2DType.FILLED, polyProps, polyFillProps);
+                poly, 10, Filled2DType.Poly, polyProps, polyFillProps);
 
             // New property objects are made, so the roof outline style does not change the zone
             // outline that was already added.
@@ -250,7 +250,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 LineStyle.Solid, 1, boundaryColor);
 
             polyFillProps = new HatchFillProperties(
-                FillStyle.HS_FDIAGONAL, boundaryColor);
+                FillStyle.Hatch, boundaryColor);
 
             polyProps.LineColor = boundaryColor;
             polyProps.PenStyle = PenStyle.Solid;
@@ -270,7 +270,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 view.AddPoly(
                     new Poly2(flatRoof.FlatRoofProps.OutsidePoly, AxisType.X_Z),
                     10,
-                    Filled2DType.FILLED,
+                    Filled2DType.Poly,
                     polyProps,
                     polyFillProps);
             }
@@ -287,7 +287,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                         view.AddPoly(
                             new Poly2(surf.RoofSurface, AxisType.X_Z),
                             10,
-                            Filled2DType.FILLED,
+                            Filled2DType.Poly,
                             polyProps,
                             polyFillProps);
                     }

@@ -307,7 +307,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             {
                 // The object is removed from the drawing first, then from the document with its
                 // undo data. Document errors are ignored.
-                view_123d.ViewFoil.Document.Remove(obj, Document.UndoMode.RemoveAllUndoStructure, false);
+                view_123d.ViewFoil.Document.Remove(obj, Document.UndoMode.None, false);
             }
             catch { }
         }
@@ -354,7 +354,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             // The object is moved into the preview's own document before being inserted, so it is
             // drawn by this view.
             obj.Document = view_123d.ViewFoil.Document;
-            view_123d.ViewFoil.Document.InsertExclusively(obj, ViewMap, Document.UndoMode.RemoveAllUndoStructure);
+            view_123d.ViewFoil.Document.InsertExclusively(obj, ViewMap, Document.UndoMode.None);
         }
 
         /// <summary>
@@ -406,7 +406,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             if (view_123d == null)
                 return null;
 
-            MeasureProperties prop = new MeasureProperties(MeasureType.Distance);
+            MeasureProperties prop = new MeasureProperties(MeasureType.Single);
             prop.TextProps.TextData.Height = 10f;
 
             return AddMeasure(line, distance, prop, control);
@@ -430,7 +430,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                     list,
                     -distance,
                     false,
-                    MeasureType.Distance,
+                    MeasureType.Single,
                     props);
             // The caller's control is stored as Tag, linking the measure back to the control it
             // belongs to.
@@ -445,7 +445,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             if (view_123d == null)
                 return null;
 
-            MeasureProperties props = new MeasureProperties(MeasureType.Height);
+            MeasureProperties props = new MeasureProperties(MeasureType.Height1);
             props.TextProps.TextData.Height = 10f;
             // The displayed text is formatted from val, and val is also used as the z value of
             // both endpoints.
@@ -458,7 +458,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                 new Vector3(line.p2.x, line.p2.y, val),
                 0.0,
                 onLeftSide,
-                MeasureType.Height,
+                MeasureType.Height1,
                 props);
                 
             measure.Tag = control;
@@ -471,7 +471,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             if (view_123d == null)
                 return null;
 
-            MeasureProperties prop = new MeasureProperties(MeasureType.Height);
+            MeasureProperties prop = new MeasureProperties(MeasureType.Height1);
             prop.TextProps.TextData.Height = 10f;
             prop.TextProps.Text = prop.GetFormatedText(pitch);
 
@@ -496,7 +496,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                 pointList, 
                 0.0, 
                 true, 
-                MeasureType.Angle, 
+                MeasureType.MultiNPoints, 
                 prop);
             measure.Tag = control;
             AddBaseObject(measure);

@@ -67,7 +67,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
         #region Constructors
         public ToolBeamBase(Document doc, BFoil foil, String undoText,
             Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
-            : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Lines)
+            : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Polyline)
         {
             this.mProperties = (AECProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseNcBeam), 0U, typeof(BaseNcBeamProperties));
             this.mBeamProperties = this.mProperties as BaseNcBeamProperties;
@@ -234,7 +234,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             Matrix34 beamMatrix = this.GetBeamMatrix(axis);
             BaseNcBeamProperties baseNcBeamProperties = new BaseNcBeamProperties(this.mBeamProperties);
             baseNcBeamProperties.lenXEditable = lenXEditable;
-            baseNcBeamProperties.AxisPosture = eAxisPosture.EndHead3;
+            baseNcBeamProperties.AxisPosture = eAxisPosture.eCenter;
             BaseNcBeam baseNcBeam = new BaseNcBeam(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
             bool result;
             if (baseNcBeam != null)
@@ -272,11 +272,11 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             bool result;
             try
             {
-                flag = base.Document.DisableAllViewMans(ViewManEnableToggleFlags.SetInvlidated);
+                flag = base.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                 Line3 axis = new Line3(this.P1, this.P2);
                 Matrix34 beamMatrix = this.GetBeamMatrix(axis);
                 BaseNcBeamProperties baseNcBeamProperties = new BaseNcBeamProperties(this.mBeamProperties);
-                baseNcBeamProperties.AxisPosture = eAxisPosture.EndHead3;
+                baseNcBeamProperties.AxisPosture = eAxisPosture.eCenter;
                 BaseRoofCrease baseRoofCrease = null;
                 BaseRoofSurface baseRoofSurface = ((Poly3W)this.CurrRoofSurface).Tag as BaseRoofSurface;
                 if (baseRoofSurface != null)
@@ -316,7 +316,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                         {
                             beamRafter = new BeamRafter(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
                             beamRafter.ConstructSolidGeometry();
-                            beamRafter.AddUndoEntry(Document.UndoMode.ModifyDocument, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
+                            beamRafter.AddUndoEntry(Document.UndoMode.CreateItem, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
                             beamRafter.InsertTreeToDocument(TreeArgs.defaultTreeArgs, base.foil, true);
                         }
                         else
@@ -602,7 +602,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
         }
         public override void Menu_CancelClick(object sender, EventArgs e)
         {
-            this.UpdateAllViews(ViewUpdateReason.ResetView);
+            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
             base.document.ToolStack.Pop(Result.Abort);
         }
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)

@@ -30,7 +30,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         public ToolBeamSelect( Document doc, BFoil foil, string undoText, Cursor cursor, TypeList selTypeList )
             : base( doc, foil, undoText, cursor, selTypeList ) {
 
-            this.flags = Tool.ToolFlags.selectTool;
+            this.flags = Tool.ToolFlags.NoPointConstruction;
             // Only the default cursor gets the box flags; a cursor passed in is used unchanged.
             if( cursor == null ) {
                 CursorBeamSelect cur = new CursorBeamSelect( this );
@@ -70,7 +70,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
 
         public override void Menu_ExitClick( object sender, System.EventArgs e ) {
             base.Menu_ExitClick( sender, e );
-            document.ToolStack.Pop( Tool.Result.Done_Ignoring );
+            document.ToolStack.Pop( Tool.Result.Abort );
         }
         #region BeamSelection
 

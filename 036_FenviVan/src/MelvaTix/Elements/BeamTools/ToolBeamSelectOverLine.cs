@@ -32,7 +32,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         public ToolBeamSelectOverLine( Document doc, BFoil foil, string undoText, Cursor cursor )
             : base( doc, foil, undoText, cursor, null ) {
             try {
-                this.flags = Tool.ToolFlags.selectTool;
+                this.flags = Tool.ToolFlags.NoPointConstruction;
             if( cursor == null ) {
                     CursorBeamSelect cur = new CursorBeamSelect( this );
                     cur.cursorFlags = CursorBeamSelectFlags.boxed | CursorBeamSelectFlags.boxArrow | CursorBeamSelectFlags.line|CursorBeamSelectFlags.cross;
@@ -199,7 +199,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         }
         public override void Menu_ExitClick( object sender, System.EventArgs e ) {
             base.Menu_ExitClick( sender, e );
-            document.ToolStack.Pop( Tool.Result.Done_Ignoring );
+            document.ToolStack.Pop( Tool.Result.Abort );
         }
         public override void SetStatusbarText() {
             base.SetStatusbarText();

@@ -375,7 +375,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             try
             {
                 // Disable OpenGL view during creation to avoid display potential errors
-                bViewManDisabled = base.Document.DisableAllViewMans(ViewManEnableToggleFlags.mdiViewChange);
+                bViewManDisabled = base.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
                 // The edge frame is local to the roof plane, so it is combined with the plane
                 // matrix to give world coordinates.
@@ -493,7 +493,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             tmpArea.AddChildElement(classRafter, false);
                         }
 
-                        tmpArea.AddUndoEntry(Document.UndoMode.escape, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.none);
+                        tmpArea.AddUndoEntry(Document.UndoMode.None, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
                         tmpArea.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                     }
                     else
@@ -502,7 +502,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                         bool isCarpentry = RoofUtils.TestExistCarpentryPlugin(parentRoofShape);
 
                         TreeUndoEntry treeUndoEntry = new TreeUndoEntry(this.document,
-                            Torvolio.CyCore.UndoRedo.UndoManager.UndoType.treeList, this.undoText);
+                            Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, this.undoText);
 
                         // Undo has to cover the same element that is removed and inserted again
                         // below, or undo would restore only part of the tree.

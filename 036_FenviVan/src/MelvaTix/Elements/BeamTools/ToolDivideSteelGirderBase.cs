@@ -103,7 +103,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					baseBeamArea.AddChildElement(element, false);
 				}
 
-				baseBeamArea.AddUndoEntry(Torvolio.CyCore.Document.UndoMode.Undo, UndoManager.UndoType.Undo);
+				baseBeamArea.AddUndoEntry(Torvolio.CyCore.Document.UndoMode.CreateItem, UndoManager.UndoType.Changed);
 
 				baseBeamArea.InsertTreeToDocument(Torvolio.CaltaRa.Elements.TreeArgs.defaultTreeArgs, foil, true);
 			}

@@ -36,7 +36,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
 
         public ToolSelectPlane3P( Document doc, BFoil foil, string undoText, Cursor cursor )
             : base( doc, foil, undoText, cursor, null ) {
-            this.flags = Tool.ToolFlags.selectTool;
+            this.flags = Tool.ToolFlags.NoPointConstruction;
             (cursor as CursorBeamSelect).cursorFlags = CursorBeamSelectFlags.boxed | CursorBeamSelectFlags.boxArrow | CursorBeamSelectFlags.plane;
         }
 
@@ -75,7 +75,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                 // preview triangle may be degenerate.
                 this.triangle.p3 = GetSpatialPoint( 0.0 );
                 DrawTarget();
-                UpdateAllViews( ViewUpdateReason.structureEdit );
+                UpdateAllViews( ViewUpdateReason.InvalidateView );
             }
             return base.OnMouseMove( sender, e, viewMap );
         }
@@ -85,7 +85,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         public override void Menu_ExitClick( object sender, System.EventArgs e ) {
             base.Menu_ExitClick( sender, e );
             // Exit pops this tool as Done_Ignoring, so the owner does not take inputPlane.
-            document.ToolStack.Pop( Tool.Result.Done_Ignoring );
+            document.ToolStack.Pop( Tool.Result.Abort );
         }
 
         //Zeichnet die Dreiecke bzw die Ebene

@@ -152,7 +152,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             {
                 this.P2 = new Vector3(this.targetPoint);
 
-                ParaSteelGirderProps.AxisPosture = eAxisPosture.calcLine;
+                ParaSteelGirderProps.AxisPosture = eAxisPosture.eCenter;
 
                 Line3 axis = new Line3(P1, P2);
 
@@ -161,7 +161,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                 BaseSteelGirderProperties girderProps = ParaSteelGirderProps.Clone() as
                     BaseSteelGirderProperties;
 
-                girderProps.AxisPosture = eAxisPosture.calcLine;
+                girderProps.AxisPosture = eAxisPosture.eCenter;
 
                 BaseSteelGirder girder = new BaseSteelGirder(base.Document,
                                 locMat,

@@ -107,7 +107,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
     public override object GetUpdateData(TreeMutationReason reason)
     {
-      if (reason == TreeMutationReason.Model)
+      if (reason == TreeMutationReason.Changed)
       {
         return null;
       }
@@ -198,10 +198,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
       }
       switch (eventArgs.EventArgs.Reason)
       {
-        case DialogChangeReason.OnVisualize:
+        case DialogChangeReason.TextureTransformed:
           OnChangeTextureRepresentation();
           break;
-        case DialogChangeReason.UserChanges:
+        case DialogChangeReason.VisualParamChanged:
           ConstructSolidGeometry();
           visualizationObject = CreateVisualizationObject();
           break;
@@ -321,7 +321,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         return true;
       }
 
-      if (FlagSet.AnyFlagsSet(modification, Modifications.Mirror | Modifications.SwitchSide | Modifications.Delete))
+      if (FlagSet.AnyFlagsSet(modification, Modifications.Mirror | Modifications.MirrowX | Modifications.Delete))
       {
         return true;
       }
@@ -412,7 +412,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     {
       try
       {
-        NcPage page = new NcPage(Bough, eRefPageTyp.Auto, true);
+        NcPage page = new NcPage(Bough, eRefPageTyp.eCenter, true);
         // The ray runs at mid width and at plus or minus half height of the auto reference page,
         // i.e. along the centre of the top or bottom face.
         return page.GetRay(0.5 * page.sizeY, 0.5 * page.sizeZ);
@@ -431,7 +431,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     {
       try
       {
-        NcPage page = new NcPage(Bough, eRefPageTyp.Auto, true);
+        NcPage page = new NcPage(Bough, eRefPageTyp.eCenter, true);
         return page.GetRay(0.5 * page.sizeY, -0.5 * page.sizeZ);
       }
       catch (Exception ex)
@@ -551,7 +551,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
               if (polyEx.Contours.Count >= 1)
               {
-                viewMan.InsertPoly3Ex(this, polyEx, lineProp, new HatchFillProperties(), V2DObjectBehaviorFlags.Visualize | V2DObjectBehaviorFlags.Select | V2DObjectBehaviorFlags.HighlightWhenSelected);
+                viewMan.InsertPoly3Ex(this, polyEx, lineProp, new HatchFillProperties(), V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable);
               }
             }
           }
@@ -665,7 +665,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     }
     public override object GetRebuildElement(object sender, TreeMutationReason reason)
     {
-      if (reason == TreeMutationReason.Model)
+      if (reason == TreeMutationReason.Changed)
       {
         // A model-driven rebuild marks the owning beam area as manually changed.
         BaseBeamArea beamArea = Parent as BaseBeamArea;
@@ -975,7 +975,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
           return false;
         }
-        NcPage page = new NcPage(Bough, eRefPageTyp.Begin, true);
+        NcPage page = new NcPage(Bough, eRefPageTyp.eFront, true);
         matrix = page.matrix;
         boxSize = new Vector3(page.sizeX, page.sizeY, page.sizeZ);
         return true;
@@ -1075,7 +1075,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         string pos = null;
         switch (type)
         {
-          case eBeamPositionType.eTimberHandCutDescriptionList:
+          case eBeamPositionType.eTimberPartsList:
             pos = "TLIST_POS";
             break;
           case eBeamPositionType.eTimberJoineryMachineList:

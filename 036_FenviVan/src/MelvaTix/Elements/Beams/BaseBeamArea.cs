@@ -126,8 +126,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
         // Beams are regenerated only when neither manual-adapt flag is set; with either flag set
         // the existing children are kept and only the geometry is rebuilt.
-        if (!(FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.AreaNetPolyAdaptAll)
-          || FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.DividePosAdaptAll)))
+        if (!(FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical)
+          || FlagSet.AnyFlagsSet(DivideProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical)))
         {
           // Old children are removed first so that regenerated beams never duplicate the previous
           // ones.
@@ -164,7 +164,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         base.UpdateModified(eventArgs);
 
         var eventDescr = eventArgs.Description;
-        if (eventDescr != BaseObjectEventDescription.NoNotifiation)
+        if (eventDescr != BaseObjectEventDescription.None)
         {
           if (eventDescr == BaseObjectEventDescription.Changed)
           {
@@ -207,7 +207,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
       {
         // Inside a crease, update and rebuild go to the enclosing roof shape when there is one,
         // otherwise to the crease; undo keeps the default delegates.
-        if (reason != TreeMutationReason.Undo)
+        if (reason != TreeMutationReason.ExChanged)
         {
           if (reason == TreeMutationReason.Changed)
           {
@@ -368,7 +368,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             currBeamProps.Height = liveLoad.z;
           }
 
-          currBeamProps.AxisPosture = eAxisPosture.PositivX;
+          currBeamProps.AxisPosture = eAxisPosture.eCenter;
           // Axis points are area-local, so the beam frame is built locally first and then
           // multiplied by the area matrix to place it globally.
           Matrix34 beamPos = Matrix34.FromTwoPoints(axis.p1, axis.p2) * areamatrix;

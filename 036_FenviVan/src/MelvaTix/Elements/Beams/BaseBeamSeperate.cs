@@ -79,7 +79,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             Document doc = theTool.Document;
 
-            bool visMode = doc.DisableAllViewMans(ViewManEnableToggleFlags.Paper);
+            bool visMode = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
             try
             {
                 BaseBeamSeperate seperatedNcBeam = new BaseBeamSeperate(doc, properties);
@@ -248,7 +248,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             switch (nameCase)
             {
                 default:
-                case TypeNameCase.PreserveName:
+                case TypeNameCase.Technical:
                     return ResourceHelper.GetString("strSeperate");
 
                 case TypeNameCase.Plural:

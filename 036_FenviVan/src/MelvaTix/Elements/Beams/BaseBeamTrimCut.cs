@@ -66,7 +66,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
           return ResourceHelper.GetString("strTrimCut");
         case TypeNameCase.Plural:
           return ResourceHelper.GetString("strTrimCut");
-        case TypeNameCase.SingularCapitalized:
+        case TypeNameCase.LongTypeName:
           return ResourceHelper.GetString("strTrimCut");
         default:
           return ResourceHelper.GetString("strTrimCut");
@@ -93,7 +93,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     static public void CutObjects(Tool theTool, BeamTrimCutProperties properties)
     {
       // disable ViewMans to protect them for invalid Selels.
-      bool change = theTool.Document.DisableAllViewMans(ViewManEnableToggleFlags.DoEvents);
+      bool change = theTool.Document.DisableAllViewMans(ViewManEnableToggleFlags.WaitCursor);
 
       // Errors are logged, not rethrown, so a failed cut leaves the tool running.
       try

@@ -109,7 +109,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             switch (nameCase)
             {
                 default:
-                case TypeNameCase.PreserveName:
+                case TypeNameCase.Technical:
                     return ResourceHelper.GetString("strBeamTiePiece");
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strBeamTiePieces");
@@ -209,7 +209,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
         #region constructors
         public BeamTrimCutProperties()
-            : base(typeof(BeamTrimCutProperties), (int)eBeamCutType.TrimCut)
+            : base(typeof(BeamTrimCutProperties), (int)eBeamCutType.CutBeam)
         {
 
         }
@@ -276,7 +276,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Only the trim cut and cut-along types have their own titles; any other subtype
                 // uses the base title.
-                if ((eBeamCutType)SubType == eBeamCutType.TrimCut)
+                if ((eBeamCutType)SubType == eBeamCutType.CutBeam)
                     return ResourceHelper.GetString("strTrimCut");
                 else if ((eBeamCutType)SubType == eBeamCutType.CutAlongBeam)
                     return ResourceHelper.GetString("strCutAlong");

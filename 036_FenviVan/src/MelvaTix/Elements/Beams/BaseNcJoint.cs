@@ -96,9 +96,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     // geometry alone.
                     this.UpdateVisualMaterials();
                     break;
-                case DialogChangeReason.AttributesUpdated:
+                case DialogChangeReason.NonVisualParamChanged:
                     break;
-                case DialogChangeReason.All:
+                case DialogChangeReason.VisualParamChanged:
                     this.ConstructSolidGeometry();
                     this.visualizationObject = CreateVisualizationObject();
                     break;
@@ -216,7 +216,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Girder Changed / Moved / ...
                 case BaseObjectEventDescription.ASSOCIATED_CHANGED:
-                case BaseObjectEventDescription.REPLACE_SOLIDS:
+                case BaseObjectEventDescription.GeometryChanged:
 
                     // The joint is rebuilt before the girders are clipped, so OnClipElement works
                     // against the current solids.
@@ -279,19 +279,19 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     {
                         case BaseObjectEventDescription.ASSOCIATED_CHANGED:
                             break;
-                        case BaseObjectEventDescription.DATA__APPLIED:
+                        case BaseObjectEventDescription.ObjectUpdated:
                             break;
-                        case BaseObjectEventDescription.DATA__REAPPLIED:
+                        case BaseObjectEventDescription.ObjectFinalizedUpdate:
                             break;
                         case BaseObjectEventDescription.Moved:
                             break;
-                        case BaseObjectEventDescription.MOTION__FINISHED:
+                        case BaseObjectEventDescription.ObjectFinalizedTransform:
                             break;
-                        case BaseObjectEventDescription.REPLACE_SOLIDS:
+                        case BaseObjectEventDescription.GeometryChanged:
                             break;
-                        case BaseObjectEventDescription.SECTION_VIEWS:
+                        case BaseObjectEventDescription.Reshaped:
                             break;
-                        case BaseObjectEventDescription.VISUALIZATION_CHANGED:
+                        case BaseObjectEventDescription.MaterialUpdated:
                             break;
                     }
                 }

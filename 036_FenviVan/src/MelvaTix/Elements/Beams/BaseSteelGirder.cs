@@ -169,7 +169,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return true;
             }
             if (FlagSet.AnyFlagsSet(modification, 
-                Modifications.BaseObjectChangeMaterial))
+                Modifications.AssignProperties))
             {
                 return true;
             }
@@ -181,7 +181,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return true;
             }
             if (FlagSet.AnyFlagsSet(modification, 
-                Modifications.BaseObjectCut))
+                Modifications.Stretch))
             {
                 return true;
             }
@@ -207,15 +207,15 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.BaseObjectCalculateMesh:
+                        case BaseObjectEventDescription.GeometryChanged:
                             break;
-                        case BaseObjectEventDescription.BaseObjectRefChanged:
+                        case BaseObjectEventDescription.ASSOCIATED_CHANGED:
                             break;
                         case BaseObjectEventDescription.Moved:
                             break;
-                        case BaseObjectEventDescription.BaseObjectMeshVersionChanged:
+                        case BaseObjectEventDescription.Reshaped:
                             break;
-                        case BaseObjectEventDescription.ObjectAddedToJoint:
+                        case BaseObjectEventDescription.Added:
                             // Adding the element to a joint makes it keep a reference to that
                             // joint.
                             this.AddReferenceTo(joint);
@@ -226,7 +226,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             // creation when the elements were added to the collection.
                             // Refresh the view to update the element settings.
                             enableViewmansAgain = this.Document.DisableAllViewMans(
-                                ViewManEnableToggleFlags.Background);
+                                ViewManEnableToggleFlags.AccumulateUpdates);
                             foreach (AECElement aecElem in joint.GetJointedElements())
                             {
                                 // Only elements the joint clips are reinserted, so their view
@@ -430,12 +430,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
             switch (nameCase)
             {
                 case TypeNameCase.Singular:
-                    // Each name case maps to its own resource key; only SingularCapitalized uses
-                    // the plural key.
+                    // Only the plural case uses the plural key.
                     return ResourceHelper.GetString("strSteelGirder");
-                case TypeNameCase.SingularCapitalized:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strSteelGirders");
-                case TypeNameCase.PluralCapitalized:
+                case TypeNameCase.Genitive:
                     return ResourceHelper.GetString("strSteelGirder");
                 default:
                     return ResourceHelper.GetString("strSteelGirder");

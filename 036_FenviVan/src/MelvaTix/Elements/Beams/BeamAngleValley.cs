@@ -181,16 +181,16 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
       switch (nameCase)
       {
-        case TypeNameCase.Full:
+        case TypeNameCase.Singular:
           {
             return singular;
           }
         // Short returns the plural name.
-        case TypeNameCase.Short:
+        case TypeNameCase.Plural:
           {
             return plural;
           }
-        case TypeNameCase.ExShort:
+        case TypeNameCase.ShortTypeName:
           {
             return shorter;
           }
@@ -327,7 +327,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
       #region set the delegates
 
-      if (reason == TreeMutationReason.Building3D)
+      if (reason == TreeMutationReason.Changed)
       {
         base.InitDelegates(reason);
       }
@@ -394,7 +394,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
           // Only a BeamPart or BeamBolt child on the BahnLast page shifts the measurement ray. The
           // ray is then clipped to the edge end points projected onto it.
-          if (elem.RefPageTyp == eRefPageTyp.BahnLast)
+          if (elem.RefPageTyp == eRefPageTyp.eTop)
           {
             rafterElem = elem;
             break;
@@ -852,7 +852,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
           NcTree theTree = new NcTree();
 
-          NcNode beam = theTree.Root.CreateBeamNode(true, properties.Name, line, eAxisPosture.Height, properties.Width,
+          NcNode beam = theTree.Root.CreateBeamNode(true, properties.Name, line, eAxisPosture.eTopMiddle, properties.Width,
             properties.Height, 0.0, 0);
 
           if (beam != null)
@@ -873,7 +873,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
               // The bottom groove is cut at 0.2 along the first face, at half depth. Its planes
               // are the roof planes shifted inward by each rafter thickness.
-              NcPage aBeam0 = new NcPage(beam, eRefPageTyp.BahnFirst);
+              NcPage aBeam0 = new NcPage(beam, eRefPageTyp.eLeft);
               Vector3 gelenkpunkt = aBeam0.matrix.MultPoint(new Vector3(0.2, 0.0, -0.5 * aBeam0.sizeZ));
 
               // compute two planes to suit the slope of both roof surfaces
@@ -980,7 +980,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
           if (DialogResult.OK == testBeam.ShowDialog(Torvolio.CyCore.Application.MDIParent as IWin32Window))
           {
             // create undo entry
-            elementsCommon.TreeUndoEntry undoEntry = new elementsCommon.TreeUndoEntry(doc, UndoManager.UndoType.Undo, undoText);
+            elementsCommon.TreeUndoEntry undoEntry = new elementsCommon.TreeUndoEntry(doc, UndoManager.UndoType.Changed, undoText);
             undoEntry.AddUndoElement(aRoof); // create undo entry for Parent element
             undoEntry.CloseEntry();
 

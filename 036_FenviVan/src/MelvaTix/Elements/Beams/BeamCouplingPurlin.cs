@@ -121,11 +121,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch (nameCase)
             {
-                case TypeNameCase.up:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strBeamCouplingPurlin");
-                case TypeNameCase.up_m:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strBeamCouplingPurlins");
-                case TypeNameCase.low:
+                case TypeNameCase.Technical:
                 // Lower case uses the same resource string as upper case.
                 default:
                     return ResourceHelper.GetString("strBeamCouplingPurlin");

@@ -46,7 +46,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             NcTree tree = new NcTree();
             // The bough is built from the given matrix, axis length, width and height, with the
             // axis posture set to ePosOben.
-            Bough = tree.Root.CreateBeamNode(true, properties.Name, globalMatrix, eAxisPosture.ePosOben, axisLen, properties.Width, properties.Height, 1);
+            Bough = tree.Root.CreateBeamNode(true, properties.Name, globalMatrix, eAxisPosture.eTopMiddle, axisLen, properties.Width, properties.Height, 1);
             Bough.Typ = 10008;
         }
 
@@ -214,7 +214,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             if (modification.AnyFlagsSet(Modifications.Delete))
                 return true;
 
-            if (modification.AnyFlagsSet(Modifications.TopologicalSelect))    // S
+            if (modification.AnyFlagsSet(Modifications.AssignProperties))    // S
                 return true;
 
             // PurlinAffectModifications is accepted as well, unlike the rafter, so the changes it
@@ -222,7 +222,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             if (modification.AnyFlagsSet(NcConstants.PurlinAffectModifications))
                 return true;
 
-            if (modification.AnyFlagsSet(Modifications.GeometricalMag | 
+            if (modification.AnyFlagsSet(Modifications.Scale | 
                                          Modifications.Mirror | 
                                          Modifications.Rotate))    // M|D|R
                 return true;

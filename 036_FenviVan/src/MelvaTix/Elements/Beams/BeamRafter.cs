@@ -294,7 +294,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             // Scaling, mirroring, rotation, deletion and selection are allowed; every other
             // change, such as a plain move, is rejected here.
-            if (modification.AnyFlagsSet(Modifications.GeometricalMag | 
+            if (modification.AnyFlagsSet(Modifications.Scale | 
                                          Modifications.Mirror | 
                                          Modifications.Rotate))    // M|D|R
                 return true;
@@ -303,7 +303,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 return true;  
 
 
-            if (modification.AnyFlagsSet(Modifications.TopologicalSelect)) // S
+            if (modification.AnyFlagsSet(Modifications.AssignProperties)) // S
                 return true;
           
             return false;
@@ -495,7 +495,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             
                             ConstructSolidGeometry();
                             break;
-                        case BaseObjectEventDescription.eChildCalculatedByParent:
+                        case BaseObjectEventDescription.Inserted:
                             // Nach dem Einfuegen wieder in die urspruengliche Dachflaeche einhaengen.
                             if( dachflaeche != null && !eventArgs.Reactive )
                             {

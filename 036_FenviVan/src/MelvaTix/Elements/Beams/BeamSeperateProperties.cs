@@ -80,10 +80,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     return (PlanePN)null;
                 NcPage[] ncPageArray = new NcPage[4]
                 {
-            new NcPage(tag1.Parent, eRefPageTyp.END),
+            new NcPage(tag1.Parent, eRefPageTyp.eBack),
             new NcPage(tag1.Parent, eRefPageTyp.eRight),
             new NcPage(tag1.Parent, eRefPageTyp.eLeft),
-            new NcPage(tag1.Parent, eRefPageTyp.START)
+            new NcPage(tag1.Parent, eRefPageTyp.eFront)
                 };
                 // Picks, among the crossing beam's END, RIGHT, LEFT and START pages, the one whose
                 // reversed normal is closest to this page's normal. That gives the pair of faces

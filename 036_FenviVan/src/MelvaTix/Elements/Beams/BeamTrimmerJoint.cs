@@ -99,7 +99,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             // A replacement rebuild marks this trimmer's side as hand edited before the base class
             // builds the element. The flag is then already on the opening when the rebuild reads
             // it.
-            if (reason == Torvolio.CaltaRa.Elements.TreeMutationReason.Replacement)
+            if (reason == Torvolio.CaltaRa.Elements.TreeMutationReason.ExChanged)
             {
                 this.SetGeometricManuelFlags(true);
             }
@@ -129,7 +129,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             // Only geometry changes can alter this element. Every other kind of modification is
             // refused.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.GeoModified))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.TransformMask))
                 return true;
 
             return false;
@@ -361,7 +361,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                                     //, die koennen in der gleichen Schicht liegen.
                                     //z.b. DG 02, Sparrenlage aussen, Vollsparren, Zugband doppel-- gleiche Schicht
                                     //ReplacementTPKindTypes.Simple ist default wert bevor das Zugband von der Oberflaeche markiert wird.
-                                    else if (trProp.Type == eReplacementTypes.Simple)
+                                    else if (trProp.Type == eReplacementTypes.RoofWindow)
                                     {
                                         trProps = trProp;
                                         break;

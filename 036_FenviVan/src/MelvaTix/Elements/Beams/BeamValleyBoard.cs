@@ -170,7 +170,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			BaseRoofShape baseRoofShape = base.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
 			if (baseRoofShape != null)
 			{
-				if (reason == TreeMutationReason.eStandAloneNew)
+				if (reason == TreeMutationReason.Inserted)
 				{
 					base.InitDelegates(reason);
 					return;
@@ -299,7 +299,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     BeamValleyBoardProperties beamProperties = this.BeamProperties;
                     NcTree ncTree = new NcTree();
                     double length = this.EdgeCoords.Length;
-                    NcNode ncNode = ncTree.Root.CreateBeamNode(true, beamProperties.Name, matrix, eAxisPosture.eUPosture, length, beamProperties.Width, beamProperties.Height, 0);
+                    NcNode ncNode = ncTree.Root.CreateBeamNode(true, beamProperties.Name, matrix, eAxisPosture.eBottomMiddle, length, beamProperties.Width, beamProperties.Height, 0);
                     if (ncNode != null)
                     {
                         ncNode.Attributes.CopyValuesFrom(beamProperties.Bough.Attributes);
@@ -467,7 +467,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 }
                 vector = rayXYZArray.Item(0).Org;
                 vector2 = rayXYZArray.Item(rayXYZArray.Count - 1).Org;
-                NcNode ncNode = new NcTree().Root.CreateBeamNode(true, ResourceHelper.GetString("strCurvedValleyBoard"), matrix, source.Length, vector3List, eAxisPosture.eVariable, beamProperties.Width, beamProperties.Height, 0, true);
+                NcNode ncNode = new NcTree().Root.CreateBeamNode(true, ResourceHelper.GetString("strCurvedValleyBoard"), matrix, source.Length, vector3List, eAxisPosture.eBottomMiddle, beamProperties.Width, beamProperties.Height, 0, true);
                 // The node carries a ray between the first and last unswept points, tagged with
                 // the first edge, and the ray origin points back to the node, tying the node to
                 // its source geometry.
@@ -699,7 +699,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 BaseRoofShape baseRoofShape = null;
                 // On rebuild the board is redrawn through its roof shape; outside a shape it
                 // rebuilds its own geometry.
-                if (eventArgs.Description == BaseObjectEventDescription.eRebuild)
+                if (eventArgs.Description == BaseObjectEventDescription.Modified)
                 {
                     baseRoofShape = (base.FindParent(typeof(BaseRoofShape)) as BaseRoofShape);
                     if (baseRoofShape != null)

@@ -110,7 +110,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strCorrugatedSheetElements");
-                case TypeNameCase.TypeName_Genitive:
+                case TypeNameCase.Genitive:
                     return ResourceHelper.GetString("strCorrugatedSheetElementGenitive");
             }
             // Every other case falls back to the singular nominative name.

@@ -100,7 +100,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch (nameCase)
             {
-                case CyGUI.Base.TypeNameCase.none:
+                case CyGUI.Base.TypeNameCase.Technical:
                     {
                         return ResourceHelper.GetString("strTrapezoidaleElement");
                     }

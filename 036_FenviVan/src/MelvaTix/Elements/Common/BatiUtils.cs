@@ -146,7 +146,7 @@ namespace FenviVan.MelvaTix.Elements.Common
         }
         public static bool GetDisableAllViewMans(Document doc)
         {
-            return doc.DisableAllViewMans(ViewManEnableToggleFlags.enableDrawing );
+            return doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates );
         }
         //---------------------------------------
         public static Poly3List CreateSufacePolys(BaseRoofShape roof)

@@ -645,11 +645,11 @@ namespace FenviVan.MelvaTix.Elements.Common
             // back in here, so a nested call returns NothingDone instead of reading half-loaded
             // controls back into the properties.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NothingDone;
+                return UpdateDialogDataResult.NoOperation;
 
             AECNcNodeElementProperties mProps = Data as AECNcNodeElementProperties;
             if (mProps == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             UpdateDialogDataResult result;
             if (updateDialogData == false)
@@ -722,7 +722,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                     groupBox.Enabled = false;
                 }
 
-                result = UpdateDialogDataResult.SetControlPropertyRecursively;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -745,7 +745,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                 mProps.Name = cboComponentTitle.Text;
                 mProps.SetComment(cboComment.Text, chkCommentInList.Checked);
 
-                result = UpdateDialogDataResult.PlacementNeeded;
+                result = UpdateDialogDataResult.DataValidated;
                 // F5 makes UpdateBeamTool show the cursor without changing the cursor style. It
                 // also pushes the new sizes to the placement tool, or to the original element's
                 // preview when there is no tool.
@@ -783,7 +783,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                     // changed.
                     mCutOutBeamProperties = mCutOutBeamOriginalComponent.NcBeamProperties.Clone() as AECNcNodeElementProperties;
                     NcStruct bough = mProps.Bough;
-                    mBeamCenter = new NcPage(bough, Torvolio.CyNcStruct.eRefPageTyp.eLoc_Pkt, true);
+                    mBeamCenter = new NcPage(bough, Torvolio.CyNcStruct.eRefPageTyp.eCenter, true);
                     // The nine offsets are computed once, from the cross-section as it is at this
                     // point. Size changes made later in the dialog do not recompute them.
                     mTransformMatrix[0] = mProps.GetCrosssectionCenterMovement(0);

@@ -127,12 +127,12 @@ namespace FenviVan.MelvaTix.Elements.Common
 			// write back half-set values.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.Unmodified;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			ComponentBaseProperties prop = this.Data as ComponentBaseProperties;
 			if (prop == null)
 			{
-				return UpdateDialogDataResult.Failed;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			UpdateDialogDataResult res;
 			// False means data to controls; true means controls to data.
@@ -143,7 +143,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 				{
 					chkManuel.Checked = FlagSet.AnyFlagsSet(prop.ManuelStatus, (int)ComponentManuelFlags.material);
 				}
-				res = UpdateDialogDataResult.Redraw;
+				res = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -157,7 +157,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 						prop.ManuelStatus = man;
 					}
 				}
-				res = UpdateDialogDataResult.PartialUpdate;
+				res = UpdateDialogDataResult.DataValidated;
 			}
 			
 			// The check box caption follows its state in both directions.

@@ -299,7 +299,7 @@ if (xRoofElement == null)
                 Vector2 p1 = new Vector2();
                 Vector2 p2 = new Vector2();
                 eWallOrientation eOrientation = eWallOrientation.left;
-                WallType eWallType = WallType.Exterior;
+                WallType eWallType = WallType.Outer;
 
                 XmlNode xmlWallX1 = xmlWallNode.Attributes.GetNamedItem("x1");
                 if (xmlWallX1 != null) p1.x = double.Parse(xmlWallX1.Value);

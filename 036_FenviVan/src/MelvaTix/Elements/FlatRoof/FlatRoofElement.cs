@@ -124,14 +124,14 @@
                     {
                         // Geometry changes rebuild the solid and replace the scene node, because
                         // the old node still holds the previous shape.
-                        case DialogChangeReason.BaseProperties:
+                        case DialogChangeReason.VisualParamChanged:
                             ConstructSolidGeometry();
                             visualizationObject = CreateVisualizationObject();
                             break;
 
                         // Display-only changes keep the geometry and refresh the existing
                         // visualization.
-                        case DialogChangeReason.Display:
+                        case DialogChangeReason.VisualHelperChanged:
                             UpdateVisualizationObject();
                             break;
                     }
@@ -158,14 +158,14 @@
 
                     // The cut-out fill is drawn one priority level below the dashed contour, so
                     // the contour line stays on top.
-                    viewMan.InsertPoly3(this, p.OutsidePoly, lp, fp, V2DObjectBehaviorFlags.MenuVisible | V2DObjectBehaviorFlags.SelectionVisible | V2DObjectBehaviorFlags.RelatedVisible, drawingPriority - 1);
+                    viewMan.InsertPoly3(this, p.OutsidePoly, lp, fp, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable, drawingPriority - 1);
                     // Zeichnen der gestrichelten Zuschneidekante.
                     fp = new HatchFillProperties(FillStyle.Empty, Color.Gray);
                     lp = new LineProperties();
                     lp.PenStyle = PenStyle.Dash;
                     // The dashed line is the drawn contour before overhangs, shown inside the
                     // filled outside polygon.
-                    viewMan.InsertPoly3(this, p.Contour, lp, fp, V2DObjectBehaviorFlags.MenuVisible | V2DObjectBehaviorFlags.SelectionVisible | V2DObjectBehaviorFlags.RelatedVisible, drawingPriority);
+                    viewMan.InsertPoly3(this, p.Contour, lp, fp, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Snapable, drawingPriority);
                 }
                 catch
                 {
@@ -437,7 +437,7 @@
                     var root = GetRoot();
                     if (ReferenceEquals(this, root))
                     {
-                        var updateData = GetUpdateData(TreeMutationReason.MutationInit);
+                        var updateData = GetUpdateData(TreeMutationReason.Changed);
                         UpdateTree(Document.UndoMode.None, updateData, false, true, false);
                     }
                     else

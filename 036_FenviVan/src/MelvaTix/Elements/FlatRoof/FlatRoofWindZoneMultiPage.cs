@@ -144,11 +144,11 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 			{
 				FlatRoofWindZoneProperties rod = this.Data as FlatRoofWindZoneProperties;
 				if(rod==null)
-					return UpdateDialogDataResult.eNothingChanged;
+					return UpdateDialogDataResult.DataTypeInvalid;
 				// Reentrancy guard. Writing control values here fires their change events, which
 				// call back into this method.
 				if(updatingDialogData)
-					return UpdateDialogDataResult.eNothingChanged;
+					return UpdateDialogDataResult.NoOperation;
 
 				updatingDialogData=true;
 				UpdateDialogDataResult res;
@@ -182,7 +182,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 					{
 					}
 
-					res = UpdateDialogDataResult.eOk_updateView;
+					res = UpdateDialogDataResult.DialogUpdated;
 				}
 				else
 				{
@@ -237,7 +237,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 						drawControl.RebuildTree(null, null);
 						previewCrtl.CreateDrawing(false);
 					}
-					res = UpdateDialogDataResult.eOk_updateModel;
+					res = UpdateDialogDataResult.DataValidated;
 				}
 				// Compares with a tolerance because the widths are doubles. Example: h = 5 and b =
 				// 8 gives "b < 2*h => e = b".
@@ -264,7 +264,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 			catch
 			{
 			}
-			return UpdateDialogDataResult.eNothingChanged;
+			return UpdateDialogDataResult.NoOperation;
 		}
 
 		/// <summary>

@@ -84,8 +84,8 @@ namespace FenviVan.MelvaTix.Elements.Panels {
             base.OnBaseObjectNotification(eventArgs);
             BaseObjectEventDescription desc = eventArgs.Description;
             switch (desc) {
-                case BaseObjectEventDescription.BoeReferencedObjectModified:
-                case BaseObjectEventDescription.BoeDetachingReferenceWithDestry: {
+                case BaseObjectEventDescription.Modified:
+                case BaseObjectEventDescription.Deleted: {
                     // von Parent aus abdrehen...
                     // Parent-Forms beachten...
                     if (this.Parent == eventArgs.Sender) // PB kann auch ein Kind sein
@@ -540,7 +540,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 }
 
                 bool added = false;
-                NcPage pref = new NcPage(nc_bough, eRefPageTyp.ePageZ);
+                NcPage pref = new NcPage(nc_bough, eRefPageTyp.eTop);
                 Matrix4 page_matrix = new Matrix4(pref.matrixInvers);
                 Plane new_plane = new Plane(new Vector3(0, 0, 1), new Vector3(0, 0, 0));
                 // The pocket is extended by ext = 2.0 beyond both ends of the page Z size, so the
@@ -604,7 +604,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
         {
             try {
                 List<Poly3Ex> solidTopPlanes = new List<Poly3Ex>();
-                NcPage pref = new NcPage(this.Bough, eRefPageTyp.ePageZ);
+                NcPage pref = new NcPage(this.Bough, eRefPageTyp.eTop);
                 Vector3 origin = pref.matrix.Origin;
                 Plane currentTopPlane = new Plane(pref.matrix.MultNormalNotNormalize(new Vector3(0, 0, 1)) * -1, origin);
 
@@ -710,7 +710,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
 
         public Poly3 GetRectPoly(bool top) {
             try {
-                NcPage pref = new NcPage(Bough, eRefPageTyp.ePage4Side);
+                NcPage pref = new NcPage(Bough, eRefPageTyp.eTop);
                 RayXYZ ray = pref.GetRay(0, 0.5 * pref.sizeZ);
 
                 if (!top) {

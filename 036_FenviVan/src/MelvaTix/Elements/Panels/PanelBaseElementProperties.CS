@@ -263,7 +263,7 @@ namespace FenviVan.MelvaTix.Elements.Panels
 
         #region AssignableProperties
         [AssignablePropertyAttribute(typeof(ResourceHelper), "strCrossSectionType",
-AssignablePropertyType.String)]
+AssignablePropertyType.STRING)]
         public string CrossSectionType
         {
             set
@@ -277,7 +277,7 @@ AssignablePropertyType.String)]
         }
 
         [AssignablePropertyAttribute(typeof(ResourceHelper), "strPageInfoTop",
-        AssignablePropertyType.String)]
+        AssignablePropertyType.STRING)]
         public string PageInfoTop
         {
             set
@@ -296,7 +296,7 @@ AssignablePropertyType.String)]
         }
 
         [AssignablePropertyAttribute(typeof(ResourceHelper), "strPageInfoBtm",
-        AssignablePropertyType.String)]
+        AssignablePropertyType.STRING)]
         public string PageInfoBtm
         {
             set

@@ -124,7 +124,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         break;
                     // ReApply keeps the geometry and only refreshes the materials on the existing
                     // scene nodes.
-                    case DialogChangeReason.ReApply:
+                    case DialogChangeReason.MaterialChanged:
                         this.UpdateVisuObject();
                         break;
 

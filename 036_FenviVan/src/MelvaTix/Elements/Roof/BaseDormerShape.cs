@@ -72,7 +72,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 if (objectDocument != null && objectDocument.DocUndoManager != null)
                 {
-                    var text = GetTypeName(TypeNameCase.Undefined);
+                    var text = GetTypeName(TypeNameCase.Singular);
                     objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, text);
                     objectDocument.DocUndoManager.AddElement(undoRoofShape);
                     return;
@@ -160,7 +160,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 var roofSurface = ((BaseRoofSurface)baseObject).RoofSurface;
                                 if (roofSurface != null)
                                 {
-                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(roofSurface), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.VisibleSelectable);
+                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(roofSurface), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Default);
                                     if (roofSurface.Holes != null)
                                     {
                                         foreach (var poly in roofSurface.Holes)
@@ -170,7 +170,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                                 var cyRoofSurface = poly as CyRoofSurface;
                                                 if (cyRoofSurface != null && cyRoofSurface.IsFromDormer)
                                                 {
-                                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(poly), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.VisibleSelectable);
+                                                    viewMan.InsertPoly3Ex(this, new Poly3Ex(poly), new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Default);
                                                 }
                                             }
                                         }
@@ -224,7 +224,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         public override bool IsMutableBy(Modifications modification)
         {
             if (FlagSet.AnyFlagsSet(modification,
-                Modifications.ShowData | Modifications.Resize | Modifications.Location | Modifications.Hide))
+                Modifications.AssignProperties | Modifications.Resize | Modifications.Location | Modifications.Delete))
             {
                 return true;
             }
@@ -267,7 +267,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 base.InitDelegates(reason);
                 return;
             }
-            if (reason != TreeMutationReason.CopyElement)
+            if (reason != TreeMutationReason.Inserted)
             {
                 if (reason == TreeMutationReason.Inserted)
                 {

@@ -124,9 +124,9 @@ namespace FenviVan.MelvaTix.Elements.Roof {
       public override IList PreparePageDialog(CyDialogPageArgs args) {
          args.PageDialog.Text = ResourceHelper.GetString("strRoofDragg");
          IList la = this.AddDialogPages(args);
-         args.PageDialog.DataEventHandling = PageEventHandlingType.None;
-         args.PageDialog.DefaultsEventHandling = PageEventHandlingType.None;
-         args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+         args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+         args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+         args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
          return la;
       }
 
@@ -302,7 +302,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
                dragg.multiTool3D = theTool;
                dragg.Parent = parentCrease;
                if (System.Windows.Forms.DialogResult.OK == dragg.ShowDialog(Torvolio.CyCore.Application.MDIParent as System.Windows.Forms.IWin32Window)) {
-                  parentCrease.InitDelegates(TreeMutationReason.Fill);
+                  parentCrease.InitDelegates(TreeMutationReason.Inserted);
                   parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
                   return true;
                }
@@ -352,7 +352,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
             if ((object)dragg != null) {
                dragg.multiTool3D = null;
                dragg.Parent = parentCrease;
-               parentCrease.InitDelegates(TreeMutationReason.Fill);
+               parentCrease.InitDelegates(TreeMutationReason.Inserted);
                parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
                (parentCrease.FindParent(typeof(BaseRoofShape))as BaseRoofShape).UpdateTree();
                return true;
@@ -591,7 +591,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
 
       public override bool IsMutableBy(Modifications modification) {
          // Only data modifications are accepted; geometric edits are refused.
-         if (FlagSet.AnyFlagsSet(modification, Modifications.Data)) {
+         if (FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties)) {
             return true;
          }
          else {

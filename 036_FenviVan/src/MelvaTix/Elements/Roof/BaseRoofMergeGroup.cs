@@ -198,13 +198,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
   {
    switch(nameCase)
    {
-    case TypeNameCase.Title:
-    case TypeNameCase.Sentence:
+    case TypeNameCase.Singular:
+    case TypeNameCase.Plural:
     default:
      return ResourceHelper.GetString("strRoofMergeGroup");
-    case TypeNameCase.Upper:
+    case TypeNameCase.Genitive:
      return ResourceHelper.GetString("strRoofMergeGroup");
-    case TypeNameCase.Lower:
+    case TypeNameCase.Technical:
      return ResourceHelper.GetString("strRoofMergeGroup");
    }
   }

@@ -106,9 +106,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             // Only the crease equal to LastCrease gets the ridge beam above the
                             // middle. Every other crease is set flush.
                             if (crease.Equals(section.LastCrease))
-                                crease.RafterRidgeType = eRafterRidgeType.eRidgeBeamAboveMiddle;
+                                crease.RafterRidgeType = eRafterRidgeType.eLapJoint;
                             else
-                                crease.RafterRidgeType = eRafterRidgeType.eRidgeBeamFlush;
+                                crease.RafterRidgeType = eRafterRidgeType.eVertial;
 
                             crease.TiePieces.Clear();
 
@@ -120,7 +120,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             {
                                 // With purlins in use, the first crease that has any purlin takes
                                 // the collar beam, whatever its height.
-                                if (dummy.IsComponentUsed(RoofComponentType.Purlin) && crease.Purlins.Count > 0)
+                                if (dummy.IsComponentUsed(RoofComponentType.CentrePurlin) && crease.Purlins.Count > 0)
                                 {
                                     newCollarBeam = true;
                                 }
@@ -150,16 +150,16 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                     // at its constructor default.
                                     switch (dummy.CollarBeamOpt)
                                     {
-                                        case eCollarBeamPos.eMiddle:
+                                        case eCollarBeamPos.Central:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eMiddle;
                                             break;
-                                        case eCollarBeamPos.eDoubleSided:
+                                        case eCollarBeamPos.BothSides:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eDoubleSided;
                                             break;
-                                        case eCollarBeamPos.eLeft:
+                                        case eCollarBeamPos.Left:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eLeft;
                                             break;
-                                        case eCollarBeamPos.eRight:
+                                        case eCollarBeamPos.Right:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eRight;
                                             break;
                                     }
@@ -291,8 +291,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 MarkerProperties mp = new MarkerProperties();
                 mp.MarkerColor = System.Drawing.Color.Blue;
 
-                viewMan.InsertPoint(this, edge.p1, mp, V2DObjectBehaviorFlags.SelectionReferencePoint | V2DObjectBehaviorFlags.Changeable);
-                viewMan.InsertLineSegment(this, edge.p1, edge.p2, new LineProperties(0.5f, Color.Blue), V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.IsSelectedSensitive | V2DObjectBehaviorFlags.Transformable);
+                viewMan.InsertPoint(this, edge.p1, mp, V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.Modifiable);
+                viewMan.InsertLineSegment(this, edge.p1, edge.p2, new LineProperties(0.5f, Color.Blue), V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.ObjectTransformable);
             }
             catch
             {

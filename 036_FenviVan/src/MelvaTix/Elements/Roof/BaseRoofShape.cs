@@ -178,7 +178,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 Poly3List surfaces = new Poly3List();
                 Matrix34 hMatrix = null;
-                if (surfaceFlags.AnyFlagsSet(RoofStyleBaseProperties.RoofSurfaceFlags.WithLevel))
+                if (surfaceFlags.AnyFlagsSet(RoofStyleBaseProperties.RoofSurfaceFlags.GlobalCoordinates))
                 {
                     // WithLevel shifts every returned surface up by the roof level, e.g. a level
                     // of 2.8 raises a point at z 1.0 to z 3.8.
@@ -273,7 +273,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 {
                     // NOMUTATION returns false in both branches, so the caller falls back to the
                     // default delegates.
-                    if (reason == TreeMutationReason.NOMUTATION)
+                    if (reason == TreeMutationReason.None)
                     {
                         return false;
                     }
@@ -288,7 +288,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             // default to the shape as root
 
-            if (reason == TreeMutationReason.NOMUTATION)
+            if (reason == TreeMutationReason.None)
             {
                 return false;
             }
@@ -454,7 +454,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         public override void TransformedTree()
         {
             base.TransformedTree();
-            AECElement root = Tree.GetRebuildElement(TreeMutationReason.USERACTION) as AECElement;
+            AECElement root = Tree.GetRebuildElement(TreeMutationReason.Changed) as AECElement;
             if (root != null)
             {
                 // The tree is rebuilt here only when this roof is not itself the rebuild root,
@@ -1649,7 +1649,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             get
             {
-                return AllowedReshapeViews._3D_ONLY;
+                return AllowedReshapeViews.Plane;
             }
             // The setter does nothing; reshaping is always limited to 3D.
             set
@@ -1902,7 +1902,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             try
             {
                 Solid returnSolid = base.CreateInverseRoofSolid(toTop, roofLayer,
-                    eRoofSolidDormerType.eRoofSolidWithoutDormer, matID, matID, 0);
+                    eRoofSolidDormerType.onlyRoofSurfaces, matID, matID, 0);
                 SolidObjCollection solidObjList = new SolidObjCollection();
                 bool tryAgain = false;
                 BaseObjectCollList dormerList = FindChildren(typeof(BaseDormerShape), true);
@@ -1930,7 +1930,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         roofLayer.Min.z--;
                         roofLayer.Max.z++;
                         Solid subSolid = dormer.CreateInverseRoofSolid(toTop, roofLayer,
-                            eRoofSolidDormerType.eRoofSolidOnlyDormer, matID, matID, tryAgain ? 0.001 : 0);
+                            eRoofSolidDormerType.onlyDormers, matID, matID, tryAgain ? 0.001 : 0);
                         roofLayer.Min.z++;
                         roofLayer.Max.z--;
                         // The backup clone is never used to restore the solid; it is only
@@ -1949,7 +1949,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 subSolid.Dispose();
                                 returnSolid.Dispose();
                                 returnSolid = base.CreateInverseRoofSolid(toTop, roofLayer,
-                                    eRoofSolidDormerType.eRoofSolidWithoutDormer, matID, matID, 0.001);
+                                    eRoofSolidDormerType.onlyRoofSurfaces, matID, matID, 0.001);
                                 continue;
                             }
                         }
@@ -2112,8 +2112,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 if (roofSurface != null)
                                 {
                                     viewMan.InsertPoly3Ex(this, new Poly3Ex(roofSurface),
-                                        new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.eV2DViewInaktiveTransition |
-                                        V2DObjectBehaviorFlags.eV2DReshapeable | V2DObjectBehaviorFlags.eV2DTouchable);
+                                        new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Visible |
+                                        V2DObjectBehaviorFlags.ReshapeHandlesVisible | V2DObjectBehaviorFlags.Selectable);
 
                                     if (roofSurface.Holes != null)
                                     {
@@ -2124,8 +2124,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                                 CyRoofSurface block = holePly as CyRoofSurface;
                                                 if (block != null && block.IsFromDormer == true)
                                                     viewMan.InsertPoly3Ex(this, new Poly3Ex(holePly),
-                                                        new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.eV2DViewInaktiveTransition |
-                                                        V2DObjectBehaviorFlags.eV2DReshapeable | V2DObjectBehaviorFlags.eV2DTouchable);
+                                                        new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Visible |
+                                                        V2DObjectBehaviorFlags.ReshapeHandlesVisible | V2DObjectBehaviorFlags.Selectable);
                                             }
                                         }
                                     }
@@ -2310,11 +2310,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             // Delegates are set up again before surfaces and the tree are rebuilt after the
             // mirror.
-            this.InitDelegates(TreeMutationReason.REQUEST_FROM_BEAM);
+            this.InitDelegates(TreeMutationReason.Transformed);
             RebuildSurfaces(true);
             ConstructSolidGeometryEx(true, false);
 
-            object updateData = this.GetUpdateData(TreeMutationReason.REQUEST_FROM_BEAM);
+            object updateData = this.GetUpdateData(TreeMutationReason.Transformed);
             this.UpdateTree(Document.UndoMode.None, updateData, false, true, false);
         }
 
@@ -2406,7 +2406,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             try
             {
                 // The undo entry is recorded before the tree leaves the document.
-                Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.eRestoreElement, this, undoText);
+                Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Deleted, this, undoText);
                 RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                 AddChildElement(window, false);
@@ -2441,9 +2441,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             switch (nameCase)
             {
-                case TypeNameCase.Upper:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strBaseRoofShape");
-                case TypeNameCase.Lower:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strBaseRoofShape");
                 default:
                     return ResourceHelper.GetString("strBaseRoofShape");
@@ -2499,13 +2499,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     DormerToolBase.ClearRoofSurfaceBuffer();
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.VisibilityChanged:
+                        case BaseObjectEventDescription.ObjectUpdated:
                             break;
-                        case BaseObjectEventDescription.Value:
-                        case BaseObjectEventDescription.Material:
+                        case BaseObjectEventDescription.Changed:
+                        case BaseObjectEventDescription.MaterialUpdated:
                             break;
                         case BaseObjectEventDescription.ObjectChanged:
-                            bool viewManDisabled = Document.DisableAllViewMans(ViewManEnableToggleFlags.FlagViewMan3DAllRedrawing | ViewManEnableToggleFlags.FlagViewManAllViewsRedrawing);
+                            bool viewManDisabled = Document.DisableAllViewMans(ViewManEnableToggleFlags.FlagViewMan3DAllRedrawing | ViewManEnableToggleFlags.AccumulateUpdates);
                             if (eventArgs.Data is BaseRoofShape)
                             {
                                 Replace(eventArgs.Data as BaseRoofShape);
@@ -2519,7 +2519,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 Document.EnableAllViewMans(true);
                             }
                             break;
-                        case BaseObjectEventDescription.Crease:
+                        case BaseObjectEventDescription.ChildElementModified:
                             // Only reactive crease changes rebuild purlins and geometry.
                             if (eventArgs.Reactive)
                             {                               
@@ -3285,7 +3285,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         public void SetRestrictGenLevelList()
         {
-            NcGenLevelElement genLevel = new NcGenLevelElement(eNcGenLevelType.eNcGenLevelNone);
+            NcGenLevelElement genLevel = new NcGenLevelElement(eNcGenLevelType.eSolidsNoGenerate);
             NcTree.GenLevelListClear();
             // Levels 200, 210 and 400 are set to none when timber details are skipped; the list is
             // always cleared in finally.
@@ -3636,7 +3636,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             base.OnBaseObjectNotification(eventArgs);
             if (eventArgs.Sender is BaseChimney &&
-                eventArgs.Description == BaseObjectEventDescription.Value &&
+                eventArgs.Description == BaseObjectEventDescription.Changed &&
                 !eventArgs.Reactive)
             {
                 // Only direct chimney value changes trigger an update, not reactive ones.
@@ -4158,7 +4158,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             Matrix4.Decompose(parentGroup.Transformation.Matrix, translation, HKScale, rotation, scale);
                             {
                                 Transform(parentGroup.Transformation.Matrix, false);
-                                GetUpdateData(TreeMutationReason.REQUEST_FROM_BEAM);
+                                GetUpdateData(TreeMutationReason.Transformed);
                             }
                             
                         }

@@ -355,7 +355,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 								{
 									TemplatePurlin p2 = currentCrease.Purlins[i];
 									if (null != p2)
-										p2.ToCreate = defaultCrease.IsComponentUsed(RoofComponentType.ePurlin);
+										p2.ToCreate = defaultCrease.IsComponentUsed(RoofComponentType.CentrePurlin);
 								}
 							}
 
@@ -374,13 +374,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 							switch (defaultCrease.CollarBeamOpt)
 							{
-								case eCollarBeamPos.eTwoBeamSides:
+								case eCollarBeamPos.BothSides:
 									cBeam.Alignment = eTiePieceAlignment.eDoubleSided;
 									break;
-								case eCollarBeamPos.eBeamLeft:
+								case eCollarBeamPos.Left:
 									cBeam.Alignment = eTiePieceAlignment.eLeft;
 									break;
-								case eCollarBeamPos.eBeamRight:
+								case eCollarBeamPos.Right:
 									cBeam.Alignment = eTiePieceAlignment.eRight;
 									break;
 								default:
@@ -530,7 +530,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 				foreach (RoofSection rs in props.RoofSections)
 				{
-					viewMan.InsertLineSegment(this, rs.ReferenceEdge.p1, rs.ReferenceEdge.p2, lp, V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.eConstructedBy);
+					viewMan.InsertLineSegment(this, rs.ReferenceEdge.p1, rs.ReferenceEdge.p2, lp, V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Visible);
 				}
 			}
 		}
@@ -658,14 +658,14 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// With SkipDormers, creases under dormers are left out. UseGlobalCoordinates
 				// raises clones by the story level; otherwise the stored surfaces are returned
 				// themselves rather than copies.
-				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.SkipDormers))
+				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.NoDormer))
 					roofCreaseList = this.FindChildren(typeof(BaseRoofCrease), true, typeof(BaseDormer));
 				else
 					roofCreaseList = this.FindChildren(typeof(BaseRoofCrease), true);
 
 				Poly3List polyList = new Poly3List();
 				Matrix34 trafo = null;
-				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.UseGlobalCoordinates))
+				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.GlobalCoordinates))
 					trafo = Matrix34.Translation(0, 0, GetLevelZ());
 
 				foreach (BaseRoofCrease bar in roofCreaseList)
@@ -916,7 +916,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// View managers stay disabled while the group is torn down and each roof is
 				// rebuilt; they are only re-enabled if they were enabled before, so a caller that
 				// had already disabled them keeps that state.
-				bool wasEnabled = Document.DisableAllViewMans(ViewManEnableToggleFlags.Ned);
+				bool wasEnabled = Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 				mg.RemoveChildren();
 				mg.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 				mg.Dispose();
@@ -971,7 +971,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					roof = new BaseRoofShape(doc, story, roofPoly, defaultProperties);
 				if (DialogResult.OK == roof.ShowDialog(Application.MDIWindow))
 				{
-					wasEnabled = doc.DisableAllViewMans(ViewManEnableToggleFlags.Ned);
+					wasEnabled = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
 					// This roof is removed only after the dialog is confirmed; on cancel the
 					// document is unchanged and the temporary roof is disposed.

@@ -169,7 +169,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 						BaseRoofWindow baseRoofWindow = (cyRoofSurface2 != null) ? (cyRoofSurface2.Tag as BaseRoofWindow) : null;
 						if (baseRoofWindow != null)
 						{
-							Poly3 openingPoly = baseRoofWindow.GetOpeningPoly3(BaseOpening.OpeningContourType.World);
+							Poly3 openingPoly = baseRoofWindow.GetOpeningPoly3(BaseOpening.OpeningContourType.Outside);
 							if (openingPoly != null && openingPoly.Points.Count > 2)
 							{
 								viewMan.InsertPoly3Ex(this, new Poly3Ex(openingPoly), lineProps, fillProps, V2DObjectBehaviorFlags.AddToTopView | V2DObjectBehaviorFlags.AddToSection);
@@ -406,8 +406,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		{
 			try
 			{
-				Poly2 poly = new Poly2(outer, Util.AxisType.Front);
-				Poly2 poly2 = new Poly2(hole, Util.AxisType.Front);
+				Poly2 poly = new Poly2(outer, Util.AxisType.XZ);
+				Poly2 poly2 = new Poly2(hole, Util.AxisType.XZ);
 				Vector2[] points = poly2.Points;
 				foreach (Vector2 pscr in points)
 				{
@@ -547,10 +547,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				Poly3List poly3List2 = new Poly3List();
 				foreach (Poly3Ex item in polys)
 				{
-					poly3List.Add(new Poly3(new Poly2(item.Contours[0], Util.AxisType.Front)));
+					poly3List.Add(new Poly3(new Poly2(item.Contours[0], Util.AxisType.XZ)));
 					for (int i = 1; i < item.Contours.Count; i++)
 					{
-						poly3List2.Add(new Poly3(new Poly2(item.Contours[i], Util.AxisType.Front)));
+						poly3List2.Add(new Poly3(new Poly2(item.Contours[i], Util.AxisType.XZ)));
 					}
 				}
 				Poly3List poly3List3 = Poly3W.Union(poly3List);
@@ -707,9 +707,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 				args.PageDialog.Text = ResourceHelper.GetString("strRoofSurface");
 				IList result = AddDialogPages(args);
-				args.PageDialog.DataEventHandling = PageEventHandlingType.FromPrepare;
-				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Timer;
-				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FromData;
+				args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 				return result;
 			}
 			catch (Exception ex)

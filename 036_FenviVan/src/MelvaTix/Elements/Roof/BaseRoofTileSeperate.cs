@@ -91,9 +91,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             // All three handlers are switched off so that dialog edits only reach the object when
             // the dialog is confirmed.
-            args.PageDialog.DataEventHandling = PageEventHandlingType.None;
-            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.None;
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
             return pages;
         }
@@ -242,7 +242,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 foreach (Line3 line in this.lineList3)
                 {
-                    viewMan.InsertLineSegment(this, line.p1, line.p2, new LineProperties(), V2DObjectBehaviorFlags.IsSelectable | V2DObjectBehaviorFlags.IsLockable);
+                    viewMan.InsertLineSegment(this, line.p1, line.p2, new LineProperties(), V2DObjectBehaviorFlags.IsSelectable | V2DObjectBehaviorFlags.Visible);
                 }
             }
         }
@@ -465,7 +465,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     {
                         // The 3D views are switched off during the bulk update; the finally block
                         // turns them back on only when this call switched them off.
-                        disable = doc.DisableAllViewMans(ViewManEnableToggleFlags.All3D);
+                        disable = doc.DisableAllViewMans(ViewManEnableToggleFlags.FlagViewMan3DAllRedrawing);
 
                         BaseRoofShape roofShape = surface.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
                         if (roofShape == null)
@@ -520,7 +520,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         public override bool IsMutableBy(Modifications modification)
         {
             // Only geometry changes can modify this element.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Geometry))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.TransformMask))
             {
                 return true;
             }

@@ -96,9 +96,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			// events itself.
 			IList arl = this.AddDialogPages(args);
 
-			args.PageDialog.DataEventHandling = PageEventHandlingType.Override;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Override;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Override;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
 
 			return (arl);
 		}
@@ -289,7 +289,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		{
 			// Only object-level modifications are allowed; every other modification type is
 			// refused.
-			if (FlagSet.AnyFlagsSet(modification, Torvolio.CyCore.Modifications.Object))
+			if (FlagSet.AnyFlagsSet(modification, Torvolio.CyCore.Modifications.Delete))
 				return true;
 
 			return false;

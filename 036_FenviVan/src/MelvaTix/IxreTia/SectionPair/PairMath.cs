@@ -301,10 +301,10 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			{
 				// links Seite (hinten)
 
-				if (move == MoveDirection.down)
-					move = MoveDirection.up;
+				if (move == MoveDirection.Left)
+					move = MoveDirection.Right;
 				else
-					move = MoveDirection.down;
+					move = MoveDirection.Left;
 
 				// Linie definieren
 				measureLine = new Line2(

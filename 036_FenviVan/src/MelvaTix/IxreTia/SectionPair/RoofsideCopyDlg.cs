@@ -476,19 +476,19 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			// Doppelte Ausføhrung vermeiden
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoChange;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult res;
 			if (updateDialogData)
 			{
 				// Aus Dialog in Werte übertragen
-				res = UpdateDialogDataResult.DialogDataTransferred;
+				res = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
 				// Von Werten in Dialog übertragen
-				res = UpdateDialogDataResult.ValuesTransferred;
+				res = UpdateDialogDataResult.DialogUpdated;
 			}
 			updatingDialogData = false;
 			return res;

@@ -361,7 +361,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 			// A tie above the purlin, or at the default location, is clipped to the ridge purlin
 			// outline, so only the overlap is drawn.
-			if (sec.RidgeStraps.Location == eTiePieceLocation.eAbove || sec.RidgeStraps.Location == eTiePieceLocation.eDefault)
+			if (sec.RidgeStraps.Location == eTiePieceLocation.eAbove || sec.RidgeStraps.Location == eTiePieceLocation.eBelow)
 			{
 				TemplatePurlin createdPurlin = null;
 				Poly2Ex polyEx1 = null;
@@ -446,7 +446,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 						// && binds tighter than ||, so the purlin index test applies only to the
 						// default location; both locations clip against the purlin.
-						if (E.Location == eTiePieceLocation.eAbove || E.Location == eTiePieceLocation.eDefault && E.PurlinIndex > -1)
+						if (E.Location == eTiePieceLocation.eAbove || E.Location == eTiePieceLocation.eBelow && E.PurlinIndex > -1)
 						{
 							TemplatePurlin createdPurlin1 = null;
 							TemplatePurlin createdPurlin2 = null;
@@ -522,7 +522,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 		{
 			if (sec == null)
 				return;
-			if ((sec.Edge.CreateProjectionEdge) && (sec.InferiorPurlin.LocationType == ePurlinLocationType.eAbove))
+			if ((sec.Edge.CreateProjectionEdge) && (sec.InferiorPurlin.LocationType == ePurlinLocationType.eRotatedLocal))
 			{
 				Poly2 projectEdgePoly = new Poly2();
 				Poly2 screwHole1 = new Poly2();
@@ -611,7 +611,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				{
 					if (CreIndex == 0 && purlinCounter1 == 0)
 					{
-						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eAbove)
+						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eTopSide)
 						{
 							DrawInferiorPurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -620,7 +620,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 					}
 					else
 					{
-						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eAbove)
+						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eTopSide)
 						{
 							DrawCentrePurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -639,7 +639,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				{
 					if (CreIndex == 0 && purlinCounter1 == 0)
 					{
-						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eBelow)
+						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eDoubleSide)
 						{
 							DrawInferiorPurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -648,7 +648,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 					}
 					else
 					{
-						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eBelow)
+						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eDoubleSide)
 						{
 							DrawCentrePurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -745,13 +745,13 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 			switch (locationType)
 			{
-				case ePurlinLocationType.eDefault:
+				case ePurlinLocationType.eVertical:
 					wallPoly.Points.Add(new Vector2(0, 0));
 					wallPoly.Points.Add(new Vector2(0, suppHeight));
 					wallPoly.Points.Add(new Vector2(jambDist, suppHeight));
 					wallPoly.Points.Add(new Vector2(jambDist, 0));
 					break;
-				case ePurlinLocationType.eAbove:
+				case ePurlinLocationType.eRotatedLocal:
 				{
 					double pitchAngle = purlinAngle;
 					// The perpendicular lies 90 degrees below the purlin angle; the wall runs from
@@ -852,7 +852,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 			if (sec.Mirroring && (sec.OppoSection != null))
 			{
-				if ((sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.eBelow) && enableActiveTracking)
+				if ((sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.eDoubleSide) && enableActiveTracking)
 					DrawRidgePurlin(sec.OppoSection, Color.Orange, transparent);
 			}
 
@@ -1248,7 +1248,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				if (ret && parentRoof!=null)
 				{
 					Crease cr = mSecLeft.RoofCreases[0] as Crease;
-					if (cr.Typ == Torvolio.CaltaRa.Elements.Roof.eCreaseTyp.eVerg)
+					if (cr.Typ == Torvolio.CaltaRa.Elements.Roof.eCreaseTyp.Shed)
 					{
 						cr.JointedCrease = null;
 						Vector2 ptStart = new Vector2();

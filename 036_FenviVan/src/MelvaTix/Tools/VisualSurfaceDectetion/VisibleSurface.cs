@@ -105,7 +105,7 @@ public VisibleSurface(Object parentObject, Poly3Ex conturs)
                 foreach (Poly2 item in poly2List)
                 {
                     // are there internal holes ?
-                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.HOLE)
+                    if (item.Winding == Torvolio.CyMath.Util.WindingRule.Clockwise)
                     {
 
                         item.RemoveUnnecessaryPoints();

@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Forms;
 using Torvolio;
-using Torvolio.UIElements;
 
 namespace Torvolio.PlugIns.PowerPlan
 {

@@ -11,7 +11,7 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.UndoRedo.UndoManager;
+using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;

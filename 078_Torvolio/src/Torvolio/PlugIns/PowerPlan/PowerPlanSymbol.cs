@@ -7,7 +7,6 @@ using System.Windows.Forms;
 
 using Torvolio.PlugIns.PowerPlan.Properties;
 
-using Torvolio.CyCore.Drawing2D;
 using Torvolio.CyCore.Graphics2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;

@@ -532,8 +532,10 @@ namespace Torvolio.PlugIns.PowerPlan
         /// <param name="flags">State flags to create the tool in. The tool has to choose
         /// from this state, what the user requests.</param>
         /// <returns>A Tool derived from the original creation tool.</returns>
-        public override Tool GetMutationTool(Modifications modification, ToolMove.ToolMoveFlags flags)
+        public override Tool GetMutationTool(Modifications modification)
         {
+            ToolMove.ToolMoveFlags flags = ToolMove.ToolMoveFlags.FinishOnMouseUp; // the views' drag asks for the move tool
+
             // No tool is offered for an undefined move. Every other move or copy is constrained to
             // wall rotation.
             if (flags.HasFlag(ToolMove.ToolMoveFlags.UndefinedMove))
@@ -545,7 +547,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // Moving, directional resizing and copying all go through wall snapping, and the flags
             // are passed on unchanged apart from the added constraint.
             if (modification.HasFlag(Modifications.Move) ||
-                modification.HasFlag(Modifications.ResizeInDirection) ||
+                modification.HasFlag(Modifications.Resize) ||
                 modification.HasFlag(Modifications.Copy))
                 return new WallSnapMoveTool(Document, Foil, flags, this);
 
@@ -601,7 +603,7 @@ namespace Torvolio.PlugIns.PowerPlan
         /// </summary>
         /// <param name="name">The name of the tool in the menu list</param>
         /// <returns>Always null</returns>
-        public override Tool GetInsertionTool(string name)
+        public Tool GetInsertionTool(string name)
         {
             return null;
         }

@@ -1,6 +1,5 @@
 using Torvolio.CyCore;
 using Torvolio.CyCore.Graphics2D;
-using Torvolio.CyCore.Graphics2D.Symbols.Devices;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Controls;

@@ -1,0 +1,12 @@
+namespace Torvolio.CyCore
+{
+	/// <summary>
+	/// The groups of the main window's layout ribbon tab that a plug-in can add tools to; the name
+	/// is the group's key.
+	/// </summary>
+	public enum LayoutRibbonGroups
+	{
+		Apps,
+		Graphic,
+	}
+}
