@@ -256,6 +256,17 @@ namespace Torvolio.CyRoof
     }
 
     /// <summary>
+    /// Takes the surface out of the crease's surface list; a surface not in it is ignored.
+    /// </summary>
+    public void RemoveSurface(CyRoofSurface surface)
+    {
+      if (surface != null)
+      {
+        mRoofSurfaces.Remove(surface);
+      }
+    }
+
+    /// <summary>
     /// The extern list is created on the first add, so ExternSurfaces stays null until then.
     /// </summary>
     public void AddExternSurface(CyRoofSurface surface)

@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // degenerate polygon.
                 if (poly3.Area > 0.00001)
                 {
-                    this.profile = new Profile2(new Poly2(poly3, AxisType.Z));
+                    this.profile = new Profile2(new Poly2(poly3, Torvolio.CyMath.Util.AxisType.Z));
                 }
                 else
                 {
@@ -233,7 +233,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 true);
             // The existing Profile2 is updated in place, and then it is handed to the sketch again
             // so the preview refreshes.
-            this.profile.profile = new Poly2(poly3d, AxisType.Z);
+            this.profile.profile = new Poly2(poly3d, Torvolio.CyMath.Util.AxisType.Z);
             this.sketchRoundedEdges.Profile = this.profile;
         }
 

@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.Graphics2D
 					{
 						case global::Torvolio.CyCore.Tools.ToolRectangle.RectType.Corners:
 						{
-							Point start = viewMap.WCtoDC(t.StartPoint);
+							Point start = viewMap.WCtoDC(t.Points[0]);
 							cursor.DrawRectangle(start, screenPoint);
 						}
 						
@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.Graphics2D
 							// point to the cursor.
 							if(t.Count == 1)
 							{
-								Point start = viewMap.WCtoDC(t.StartPoint);
+								Point start = viewMap.WCtoDC(t.Points[0]);
 								
 								Point current = viewMap.WCtoDC(point);
 

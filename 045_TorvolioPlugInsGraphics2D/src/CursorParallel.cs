@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 			PolyToolParallel polyToolParallel = Tool as PolyToolParallel;
 			// The poly preview is drawn before the XOR block, outside it.
-			if(polyToolParallel != null && polyToolParallel.Count > 0)
+			if(polyToolParallel != null && polyToolParallel.Poly.PointCount > 0)
 				DrawViewManLines2D(graphics, viewMap, Vector3.zeroVector, polyToolParallel.ParallelPoly.GetEdges());
 
 			using(Cursor.GdiXorDrawing cursor = new Cursor.GdiXorDrawing(graphics, this.lineWidth, this.lineColor))

@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 				// Transformable brushes are fitted to the same inset rectangle the fill uses.
 				if( prvFillProperties.FillProperties.IsTransformableBrush( brush ) ) {
 					Rectangle clip_rect = new Rectangle( ( int ) rect.Left + 11, ( int ) rect.Top + 11, ( int ) rect.Width - 22, ( int ) rect.Height - 22 );
-					prvFillProperties.FillProperties.TransformBrush( brush, clip_rect, Application.ActiveViewMap as ViewMap2D, new Point( 0, 0 ) );
+					prvFillProperties.FillProperties.TransformBrush( brush, clip_rect );
 				}
 				using( brush ) {
 					switch( data.Filled2DType ) {
@@ -307,7 +307,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 		#region Windows Form Designer generated code
 		/// <exclude/>
 		private void InitializeComponent() {
-			System.Resources.ComponentResourceManager resources = new System.Resources.ComponentResourceManager( typeof( Filled2DPropertyPage ) );
+			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager( typeof( Filled2DPropertyPage ) );
 			this.grpFillProps = new System.Windows.Forms.GroupBox();
 			this.previewPanel = new System.Windows.Forms.Panel();
 			this.prvFillProperties = new Torvolio.CyCore.Graphics2D.FillPropertiesPreview();

@@ -1232,7 +1232,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // With a preselected object the contour tool was pushed with the second argument
                 // true, so it is applied at once here and then popped with ABORT. Only the chooser
                 // path leaves the tool waiting on the stack for user input.
-                tool.AddToContour();
+                tool.LocalCreateCompleteContour();
                 activeView.Document.ToolStack.Pop(Tool.Result.Abort);
             }
         }

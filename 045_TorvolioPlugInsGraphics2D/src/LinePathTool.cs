@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.Graphics2D
                     this.Poly.Closed = true;
                 }
             }
-            BaseLinePath img = new BaseLinePath(this.document, viewSpecific, this.Poly, this.lineProps, true, true);
+            BaseLinePath img = new BaseLinePath(this.document, viewSpecific, this.Poly, this.lineProps);
             // View-specific objects go into the starting view only; all others go onto the tool's
             // foil.
             if (img.IsViewSpecific)

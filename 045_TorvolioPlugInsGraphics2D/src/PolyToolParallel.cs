@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.Poly.Points.Clear();
         result = Tool.Result.GoOn;
       }
-      else if (this.Count == 1)
+      else if (this.Poly.PointCount == 1)
         this.optionsControl = (ToolOptionsControl) new DistanceOptionsControl((Tool) this);
       return result;
     }

@@ -47,7 +47,6 @@ namespace Torvolio.PlugIns.Graphics2D
 				// Points and Count are both reset so the next click starts a new rectangle. Wait
 				// is always returned, even after Completed, so the tool stays active.
 				Points.Clear();
-				Count = 0;
 			}
 			return Result.GoOn;
 		}

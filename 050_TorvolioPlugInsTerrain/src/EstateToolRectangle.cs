@@ -31,7 +31,7 @@ namespace Torvolio.Plugins.Terrain
 		#region Constructors (1) 
 
 		public EstateToolRectangle(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Standard)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Normal)
 		{
 			if (cursor == null)
 			{
@@ -109,9 +109,8 @@ namespace Torvolio.Plugins.Terrain
 
 			BFoil foil = env.Terrain.TerrainObject.Foil.BaseObjectList.Contains (Foil) ? Foil : env.Terrain.TerrainObject.Foil;
 			document.Insert (estate, foil, ResourceHelper.GetString ("strInsertEstate"));
-			// Both the points and Count are reset so that the next click starts a new rectangle.
+			// The points are reset (Count with them) so that the next click starts a new rectangle.
 			base.Points.Clear();
-			Count = 0;
 		}
 		// Public Methods (1) 
 

@@ -181,7 +181,7 @@ namespace Torvolio.Plugins.Terrain
 			formingTools.ToolName = ResourceHelper.GetString("TerrainForm");
 			// TYPE_0 group: it only holds sub-tools and has no click handler of its own. The
 			// forming tools are attached to it below.
-			formingTools.ToolType = ToolsData.TypeOfTool.TYPE_0;
+			formingTools.ToolType = ToolsData.TypeOfTool.Menu;
 			formingTools.ToolImageIndex = this.img_idxFormHill;
 			formingTools.SubOrHowTools = new ToolsDataList();
 			formingTools.RibbonGroup = TerrainRibbonGroups.RibbonGroup1;
@@ -323,7 +323,7 @@ namespace Torvolio.Plugins.Terrain
 			elementsTools.ToolName = ResourceHelper.GetString("TerrainElements");
 			// A second TYPE_0 group for garden elements. It has a tooltip, which the forming group
 			// does not set.
-			elementsTools.ToolType = ToolsData.TypeOfTool.TYPE_0;
+			elementsTools.ToolType = ToolsData.TypeOfTool.Menu;
 			elementsTools.ToolImageIndex = this.img_idxElementsBed;
 			elementsTools.ToolTipText = elementsTools.ToolName;
 			elementsTools.SubOrHowTools = new ToolsDataList();
@@ -531,10 +531,10 @@ namespace Torvolio.Plugins.Terrain
 			this.m_Terrain.CategoryTools.Add(fenceTools);
 
 			// Two fence property objects are registered for the same BaseFence type: the default
-			// one and one for PathPlaneType.PLANE. The dialog handler accepts both because it
+			// one and one for PathPlaneType.FollowTerrain. The dialog handler accepts both because it
 			// compares only BaseObjectType.
 			this.m_plugInHost.RegisterBasePropertiesObject(new BaseFenceProperties(typeof(BaseFence), true));
-			this.m_plugInHost.RegisterBasePropertiesObject(new BaseFenceProperties(typeof(BaseFence), PathPlaneType.PLANE, true));
+			this.m_plugInHost.RegisterBasePropertiesObject(new BaseFenceProperties(typeof(BaseFence), (int)PathPlaneType.FollowTerrain, true));
 
 			ToolsData fenceToolsHorizontalPolygon = new ToolsData(ResourceHelper.GetGuid("FencePolyHorizontal"));
 			fenceToolsHorizontalPolygon.ToolType = ToolsData.TypeOfTool.TYPE_2;
@@ -607,7 +607,7 @@ namespace Torvolio.Plugins.Terrain
 			northArrowTools.ToolName = Strings.strNorthArrow;
 			// TYPE_1 in the category with RibbonToolType TYPE_2 on the ribbon. This is a
 			// single-action button that has a click handler and no sub-tools.
-			northArrowTools.ToolType = ToolsData.TypeOfTool.TYPE_1;
+			northArrowTools.ToolType = ToolsData.TypeOfTool.ButtonWithoutState;
 			northArrowTools.ToolImageIndex = this.img_idxNorthArrow;
 			northArrowTools.ToolTipText = northArrowTools.ToolName;
 			northArrowTools.RibbonGroup = TerrainRibbonGroups.RibbonGroup6;
@@ -620,7 +620,7 @@ namespace Torvolio.Plugins.Terrain
 			//
 			ToolsData excavationTools = new ToolsData(ResourceHelper.GetGuid("TerrainVolume"));
 			excavationTools.ToolName = Strings.strTerrainVolume;
-			excavationTools.ToolType = ToolsData.TypeOfTool.TYPE_1;
+			excavationTools.ToolType = ToolsData.TypeOfTool.ButtonWithoutState;
 			excavationTools.RibbonToolType = ToolsData.TypeOfTool.TYPE_2;
 			excavationTools.ToolImageIndex = this.img_idxExcavation;
 			excavationTools.SubOrHowTools = new ToolsDataList();
@@ -693,7 +693,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementBedToolPolygon"),
 													null,
-													Tool.ExclusiveMode.HIGHLIGHT);
+													Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -706,7 +706,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementPathToolPolygon"),
 													null,
-													Tool.ExclusiveMode.HIGHLIGHT);
+													Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -718,7 +718,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementPathToolPolygon"),
 													null,
-													Tool.ExclusiveMode.HIGHLIGHT);
+													Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -731,7 +731,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainElementTerraceToolPolygon"),
 														null,
-														Tool.ExclusiveMode.HIGHLIGHT);
+														Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -744,7 +744,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementWaterToolPolygon"),
 													null,
-													Tool.ExclusiveMode.HIGHLIGHT);
+													Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -755,7 +755,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementRiverToolPolygon"),
 													null,
-													Tool.ExclusiveMode.HIGHLIGHT);
+													Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -766,7 +766,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("strToolSpline"),
 													null,
-													Tool.ExclusiveMode.HIGHLIGHT);
+													Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -781,7 +781,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormHillToolRect"),
 														null,
-														Tool.ExclusiveMode.HIGHLIGHT);
+														Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -793,7 +793,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormHollowToolRect"),
 														null,
-														Tool.ExclusiveMode.HIGHLIGHT);
+														Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -805,7 +805,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormPlateauToolRect"),
 														null,
-														Tool.ExclusiveMode.HIGHLIGHT);
+														Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -817,7 +817,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainFormBankToolLine"),
 													null,
-													Tool.ExclusiveMode.HIGHLIGHT);
+													Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -829,7 +829,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormDrainToolLine"),
 														null,
-														Tool.ExclusiveMode.HIGHLIGHT);
+														Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -841,7 +841,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormSlopeToolRect"),
 														null,
-														Tool.ExclusiveMode.HIGHLIGHT);
+														Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -856,7 +856,7 @@ namespace Torvolio.Plugins.Terrain
 																view.ActiveFoil,
 																ResourceHelper.GetString("TerrainContoursHow1"),
 																null,
-																Tool.ExclusiveMode.HIGHLIGHT);
+																Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -870,7 +870,7 @@ namespace Torvolio.Plugins.Terrain
 																view.ActiveFoil,
 																ResourceHelper.GetString("TerrainContoursHow1"),
 																null,
-																Tool.ExclusiveMode.HIGHLIGHT);
+																Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -885,7 +885,7 @@ namespace Torvolio.Plugins.Terrain
 						view.ActiveFoil,
 						ResourceHelper.GetString("TerrainElementsHow4"),
 						null,
-						Tool.ExclusiveMode.HIGHLIGHT
+						Tool.ExclusiveMode.Exclusive
 						);
 			view.Document.ToolStack.Push(tool, true);
 			// The ToolChoosePlane created here is never pushed or stored. Only its constructor's
@@ -899,7 +899,7 @@ namespace Torvolio.Plugins.Terrain
 												 view.ActiveFoil,
 												 ResourceHelper.GetString("strEstateToolSpline"),
 												 null,
-												 Tool.ExclusiveMode.HIGHLIGHT);
+												 Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -915,7 +915,7 @@ namespace Torvolio.Plugins.Terrain
 												 view.ActiveFoil,
 												 ResourceHelper.GetString("TerrainFormToolRect"),
 												 null,
-												 Tool.ExclusiveMode.HIGHLIGHT);
+												 Tool.ExclusiveMode.Exclusive);
 
 			view.Document.ToolStack.Push(tool, true);
 		}
@@ -942,7 +942,7 @@ namespace Torvolio.Plugins.Terrain
 								view.ActiveFoil,
 								false,
 								true,
-								PathPlaneType.HORIZONTAL);
+								PathPlaneType.Horizontal);
 			view.Document.ToolStack.Push(fenceTool, true);
 		}
 
@@ -954,7 +954,7 @@ namespace Torvolio.Plugins.Terrain
 								view.ActiveFoil,
 								false,
 								true,
-								PathPlaneType.HORIZONTAL);
+								PathPlaneType.Horizontal);
 			view.Document.ToolStack.Push(fenceTool, true);
 
 			// Pushed after the fence tool, so the plane chooser sits on top of the stack and runs
@@ -970,7 +970,7 @@ namespace Torvolio.Plugins.Terrain
 											view.ActiveFoil,
 											false,
 											true,
-											PathPlaneType.PLANE);
+											PathPlaneType.FollowTerrain);
 			// The "follow terrain" button builds a PLANE fence, and the "follow terrain planar"
 			// button below builds a TERRAIN fence.
 			view.Document.ToolStack.Push(fenceTool, true);
@@ -983,7 +983,7 @@ namespace Torvolio.Plugins.Terrain
 											view.ActiveFoil,
 											false,
 											true,
-											PathPlaneType.TERRAIN);
+											PathPlaneType.FollowTerrainTopPlanar);
 			view.Document.ToolStack.Push(fenceTool, true);
 		}
 		//
@@ -1266,7 +1266,7 @@ namespace Torvolio.Plugins.Terrain
 
 				// One property type serves both element kinds. WATER gets the pond page, and every
 				// other Style gets the river page bound to the same object.
-				if (terrainElementWaterProperties.Style == TerrainElementWater.Style.WATER)
+				if (terrainElementWaterProperties.Style == TerrainElementWater.Style.Lake)
 				{
 					var terrainElementWaterPropertiesPage = new TerrainElementWaterPropertiesPage();
 					terrainElementWaterPropertiesPage.SetDataReference(terrainElementWaterProperties);

@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.Terrain {
                     ab.InitializeSelection(ah.Materials, 0);
                 }
 
-                t.FileTypeCategory = IOManager.IOCategories[AECCategoryType.ProfileFrames];
+                t.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Profiles];
                 // Only the first texture transform is bound to the selector.
                 ac.TextureTransform = ah.TextureTransformList[0];
             }
@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.Terrain {
             // These steps run in both directions. The complex-profile group is enabled only for
             // ProfileType.Complex, and the settings panel only while Create is checked.
             r.Profile = ah.Face;
-            j.Enabled = v.SelectedIndex == (int)ProfileType.Complex;
+            j.Enabled = v.SelectedIndex == (int)ProfileType.Profile2;
             ag.Enabled = af.Checked;
             updatingDialogData = false;
             return result;
@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.Terrain {
             }
 
             IFileTypeCategory y =
-               IOManager.IOCategories[AECCategoryType.ProfileFrames];
+               IOManager.IOCategories[AECCategoryType.Profiles];
             if (y != null) {
                 if (y.IORegister.FindLoaderByExtension(x.FileName) is ProfileLoader z) {
                     if (z.Load(x.FileName) is Profile2 @as) {

@@ -57,7 +57,7 @@ namespace Torvolio.Plugins.Terrain
 			if (tlsProps == null)
 			{
 				tlsProps = new TerrainElementBedProperties(true);
-				tlsProps.ReadDefaults(new CyDialogDefaultsEventArgs(tlsProps, toolDataFromReg: false));
+				tlsProps.ReadDefaults(new CyDialogDefaultsEventArgs(tlsProps, false));
 				currentProps.Add(tlsProps);
 			}
 			// A count of one means only the bed properties are present, so a border entry is added

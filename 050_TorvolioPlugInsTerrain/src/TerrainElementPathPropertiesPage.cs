@@ -333,7 +333,7 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.numHeightBelowGround, "numHeightBelowGround");
 			this.numHeightBelowGround.MaxValue = 500000000000D;
 			this.numHeightBelowGround.Name = "numHeightBelowGround";
-			this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// label1
 			// 
@@ -346,7 +346,7 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.MaxValue = 500000000000D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblWidth
 			// 
@@ -360,7 +360,7 @@ namespace Torvolio.Plugins.Terrain
 			this.numWidth.MaxValue = 500000D;
 			this.numWidth.MinValue = 0.1D;
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// TerrainElementPathPropertiesPage
 			// 

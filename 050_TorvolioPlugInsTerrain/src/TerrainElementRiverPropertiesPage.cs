@@ -182,7 +182,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numArea, "numArea");
             this.numArea.MaxValue = 500000000D;
             this.numArea.Name = "numArea";
-            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DistanceSquared;
+            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Area;
             // 
             // label2
             // 
@@ -195,7 +195,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numHeightBelowGround, "numHeightBelowGround");
             this.numHeightBelowGround.MaxValue = 500000000D;
             this.numHeightBelowGround.Name = "numHeightBelowGround";
-            this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // label1
             // 
@@ -208,7 +208,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MaxValue = 500000000D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblWidth
             // 
@@ -222,7 +222,7 @@ namespace Torvolio.Plugins.Terrain
             this.numWidth.MaxValue = 5000000D;
             this.numWidth.MinValue = 0.1D;
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // TerrainElementRiverPropertiesPage
             // 

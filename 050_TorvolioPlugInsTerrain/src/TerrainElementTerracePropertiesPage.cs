@@ -265,7 +265,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numVolume, "numVolume");
             this.numVolume.MaxValue = 5E+09;
             this.numVolume.Name = "numVolume";
-            this.numVolume.ValueType = Torvolio.CyGUI.Controls.NumericValueType.VolumeUnits;
+            this.numVolume.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Volume;
             // 
             // lblArea
             // 
@@ -278,7 +278,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numArea, "numArea");
             this.numArea.MaxValue = 5E+09;
             this.numArea.Name = "numArea";
-            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.AreaUnits;
+            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Area;
             // 
             // label2
             // 

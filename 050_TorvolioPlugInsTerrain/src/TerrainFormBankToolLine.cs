@@ -62,7 +62,7 @@ namespace Torvolio.Plugins.Terrain
 
                     // Graded mode inserts no embankment object at all, only the height points it
                     // produced.
-                    if (newFormBank.CombineMode != BTerrain.TerrainOp.Graded)
+                    if (newFormBank.CombineMode != BTerrain.TerrainOp.Replace)
                     {
                         BEnvironment environ = AECManager.GetEnvironment(document);
                         // Inserts on the tool's foil when that foil belongs to the terrain object,
@@ -88,7 +88,7 @@ namespace Torvolio.Plugins.Terrain
                             BEnvironment environ = AECManager.GetEnvironment(document);
                             // View painting and updates stay off during the batch insert; views
                             // are re-enabled only if this call disabled them.
-                            bool disable = document.DisableAllViewMans(ViewManEnableToggleFlags.NoPaint | ViewManEnableToggleFlags.NoUpdate);
+                            bool disable = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                             try
                             {
                                 // Terrain recalculation is held back so all points go in with one

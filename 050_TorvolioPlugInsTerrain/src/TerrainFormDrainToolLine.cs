@@ -27,14 +27,14 @@ namespace Torvolio.Plugins.Terrain
             if (cursor == null)
                 this.cursor = new TerrainFormDrainCursor(this);
 
-            adjustAtObjectFlags = SnapOnObjectFlags.Sides;
+            adjustAtObjectFlags = SnapOnObjectFlags.Edge;
             // The stored TerrainFormDrain properties at index 0 are reused and changed in place;
             // only when none are stored does a fresh set with defaults get created.
             Props = (TerrainFormDrainProperties)Application.BaseProps.FindBaseProperties(typeof(TerrainFormDrain), 0);
             if (Props == null)
             {
                 Props = new TerrainFormDrainProperties();
-                Props.ReadDefaults(new CyGUI.Base.CyDialogDefaultsEventArgs(Props));
+                Props.ReadDefaults(new CyGUI.Base.CyDialogDefaultsEventArgs(Props, false));
             }
         }
 
@@ -54,7 +54,7 @@ namespace Torvolio.Plugins.Terrain
                     drain.Props.EditInDialog = false;
                     // In Combine mode the drain itself is not inserted; its height points are
                     // inserted instead.
-                    if (drain.CombineMode != BTerrain.TerrainOp.Combine)
+                    if (drain.CombineMode != BTerrain.TerrainOp.Replace)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(document);
                         // Insert into the tool's foil if the terrain group holds it, else into the
@@ -69,7 +69,7 @@ namespace Torvolio.Plugins.Terrain
                             // Each point gets its own defaults; only the position comes from the
                             // drain.
                             TerrainFormHeightPointProperties newProps = new TerrainFormHeightPointProperties(hp.Position);
-                            newProps.ReadDefaults(new CyGUI.Base.CyDialogDefaultsEventArgs(newProps));
+                            newProps.ReadDefaults(new CyGUI.Base.CyDialogDefaultsEventArgs(newProps, false));
                             TerrainFormHeightPoint newHp = new TerrainFormHeightPoint(document, newProps);
                             newlist.Add(newHp);
                         }
@@ -80,7 +80,7 @@ namespace Torvolio.Plugins.Terrain
                             BEnvironment environment = AECManager.GetEnvironment(document);
                             // View managers are re-enabled in finally only when the returned flag
                             // is true.
-                            bool oldEnableAllViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.Standard);
+                            bool oldEnableAllViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
                             try
                             {

@@ -20,7 +20,7 @@ namespace Torvolio.Plugins.Terrain
         private TerrainFormHeightLineProperties props;
 
         public TerrainFormHeightLineToolPolygon(Document doc, BFoil foil, String undoText, Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
-            : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.CatmullRoomSpline)
+            : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Spline)
         {
             if (cursor == null)
                 this.cursor = new CursorCatmullRoomSpline(this);
@@ -31,7 +31,7 @@ namespace Torvolio.Plugins.Terrain
             if (props == null)
             {
                 props = new TerrainFormHeightLineProperties(new Vector3List());
-                props.ReadDefaults(new CyGUI.Base.CyDialogDefaultsEventArgs(props));
+                props.ReadDefaults(new CyGUI.Base.CyDialogDefaultsEventArgs(props, false));
             }
         }
 

@@ -26,7 +26,7 @@ namespace Torvolio.Plugins.Terrain
         {
             // Reuses the registered base properties for height points if there are any; otherwise
             // a fresh set is built from the dialog defaults.
-            alt = (TerrainFormHeightPointProperties)Application.BaseProps.FindBaseProperties(typeof(TerrainFormHeightPoint));
+            alt = (TerrainFormHeightPointProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(TerrainFormHeightPoint), 0);
             if (alt == null)
             {
                 alt = new TerrainFormHeightPointProperties(new Vector3());

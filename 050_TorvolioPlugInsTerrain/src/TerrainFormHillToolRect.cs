@@ -27,12 +27,12 @@ namespace Torvolio.Plugins.Terrain
 
             // Shared properties are used when registered, so edits persist between uses of the
             // tool; otherwise defaults are read.
-            hillProperties = (TerrainFormHillProperties)Application.BaseProps.FindBaseProperties(typeof(TerrainFormHill));
+            hillProperties = (TerrainFormHillProperties)Application.BaseProps.FindBaseProperties(typeof(TerrainFormHill), 0);
 
             if (hillProperties == null)
             {
                 hillProperties = new TerrainFormHillProperties();
-                hillProperties.ReadDefaults(new CyDialogDefaultsEventArgs(hillProperties));
+                hillProperties.ReadDefaults(new CyDialogDefaultsEventArgs(hillProperties, false));
             }
 
         }
@@ -64,7 +64,7 @@ namespace Torvolio.Plugins.Terrain
 
                     // In replace mode the hill itself is never inserted; only one height point per
                     // hill point is, each with default properties.
-                    if (terrainFormHill.CombineMode != BTerrain.TerrainOp.OrReplace)
+                    if (terrainFormHill.CombineMode != BTerrain.TerrainOp.Replace)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(this.document);
                         this.document.Insert(terrainFormHill, environment.Terrain.TerrainObject.Foil.BaseObjectList.Contains(this.Foil) ? this.Foil : environment.Terrain.TerrainObject.Foil, ResourceHelper.GetString("strInsertHill"));
@@ -76,7 +76,7 @@ namespace Torvolio.Plugins.Terrain
                         foreach (Vertex3 vertex in terrainFormHill.HeightPoints)
                         {
                             TerrainFormHeightPointProperties terrainFormPointProps = new TerrainFormHeightPointProperties(vertex.Position);
-                            terrainFormPointProps.ReadDefaults(new CyDialogDefaultsEventArgs(terrainFormPointProps));
+                            terrainFormPointProps.ReadDefaults(new CyDialogDefaultsEventArgs(terrainFormPointProps, false));
 
                             TerrainFormHeightPoint hill = new TerrainFormHeightPoint(this.document, terrainFormPointProps);
                             hills.Add(hill);
@@ -90,7 +90,7 @@ namespace Torvolio.Plugins.Terrain
                             // View managers stay disabled while many height points are inserted;
                             // they are re-enabled in the finally block only if this call reported
                             // disabling them.
-                            bool flag = this.document.DisableAllViewMans(ViewManEnableToggleFlags.GARBAGE | ViewManEnableToggleFlags.ONLY_OTHER_TYPES);
+                            bool flag = this.document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                             try
                             {
                                 // Terrain updates are held back during the batch insert. The

@@ -24,7 +24,7 @@ namespace Torvolio.Plugins.Terrain
 
         public TerrainFormHollowToolRect(Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode)
            :
-           base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.RectTwoPoints)
+           base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Normal)
         {
             // Without a supplied cursor the tool creates its default one.
             if (cursor == null)
@@ -93,7 +93,7 @@ namespace Torvolio.Plugins.Terrain
                             BEnvironment envi = AECManager.GetEnvironment(document);
 
                             // do inserting
-                            bool enabled = document.DisableAllViewMans(ViewManEnableToggleFlags.ModelSpaceDisplayMans | ViewManEnableToggleFlags.PaperSpaceDisplayMans);
+                            bool enabled = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                             try
                             {
                                 // Hold terrain updates while the batch of height points is

@@ -49,7 +49,7 @@ namespace Torvolio.Plugins.Terrain
     		
             // The shared plateau properties are used when they are registered. Otherwise a fresh
             // set is filled from the dialog defaults.
-            properties = (TerrainFormPlateauProperties)Application.BaseProps.FindBaseProperties(typeof(TerrainFormPlateau));
+            properties = (TerrainFormPlateauProperties)Application.BaseProps.FindBaseProperties(typeof(TerrainFormPlateau), 0);
             if(properties == null)
             {
                 properties = new TerrainFormPlateauProperties();
@@ -92,7 +92,7 @@ namespace Torvolio.Plugins.Terrain
 
                     // In replace mode the plateau itself is not inserted; only its height points
                     // are, as separate height point elements.
-                    if (terrainPlateau.CombineMode != BTerrain.TerrainOp.topOpReplace)
+                    if (terrainPlateau.CombineMode != BTerrain.TerrainOp.Replace)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(document);
                         // The plateau goes into the tool's foil only when that foil is a child of
@@ -119,7 +119,7 @@ namespace Torvolio.Plugins.Terrain
                             // Views are disabled during the bulk insert so they are not rebuilt
                             // and redrawn for each point. They are re-enabled only if this call
                             // disabled them.
-                            bool doViewReenable = document.DisableAllViewMans(ViewManEnableToggleFlags.rebuild|ViewManEnableToggleFlags.redraw);
+                            bool doViewReenable = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                             try
                             {
                                 // The terrain is locked so it does not update once per inserted

@@ -105,7 +105,7 @@ namespace Torvolio.Plugins.Terrain
                     terrainFormSlope.Props.EditInDialog = false;
                     // In cut-away mode the slope itself is never inserted. Only height points
                     // built from its HeightPoints are inserted.
-                    if (terrainFormSlope.CombineMode != BTerrain.TerrainOp.CutAway)
+                    if (terrainFormSlope.CombineMode != BTerrain.TerrainOp.Replace)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(document);
                         // The tool's foil is used when it belongs to the terrain foil's list.
@@ -128,7 +128,7 @@ namespace Torvolio.Plugins.Terrain
                             BEnvironment environment = AECManager.GetEnvironment(document);
                             // View updates are held off during the bulk insert and turned back on
                             // only if this call disabled them.
-                            bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.UpdateWindows);
+                            bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                             try
                             {
                                 // The terrain update lock is not inside the finally block, so an

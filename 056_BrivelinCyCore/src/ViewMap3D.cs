@@ -2529,6 +2529,77 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// Puts the point onto the top of the surface below or above it (a vertical ray from high
+		/// above): onto the node when one is given, else onto the highest of the intersection
+		/// nodes, else onto the scene of the 3D view map leaving out the excluded nodes. Without a
+		/// hit the point keeps its height. Returns the point itself.
+		/// </summary>
+		public static Vector3 GetTopInterSectionPoint(Vector3 point, ViewMap3D viewMap, SceneNodeList excludedNodes,
+			SceneNodeList intersectionNodes, Torvolio.CyVisu.Geometry.SceneNode node)
+		{
+			double top = point.z + 10000.0;
+			double height;
+			int face;
+			if (node != null || intersectionNodes != null)
+			{
+				if (GetSurfaceHeight(point.x, point.y, top, node != null ? new SceneNodeList { node } : intersectionNodes, null, null, out height))
+				{
+					point.z = height;
+				}
+			}
+			else if (viewMap != null && viewMap.SceneGraph != null)
+			{
+				Ray ray = new Ray(new Vector3(point.x, point.y, top), new Vector3(0.0, 0.0, -1.0));
+				ISceneNode hitNode = null;
+				if (viewMap.SceneGraph.GetRayIntersection(ray, excludedNodes ?? new SceneNodeList(), ref hitNode, new Vector3(), null, null, out face) && ray.length < double.MaxValue)
+				{
+					point.z = top - ray.length;
+				}
+			}
+			return point;
+		}
+
+		/// <summary>
+		/// The scene nodes that a search for the surface below a point leaves out: the
+		/// visualization of the objects on the document's foils that cannot be selected, the node
+		/// of the given object and the given nodes.
+		/// </summary>
+		public static SceneNodeList GetExcludedSceneNodes(Document document, ViewMap3D viewMap, BaseObject excludedObject,
+			SceneNodeList excludedNodes)
+		{
+			SceneNodeList result = new SceneNodeList();
+			foreach (IBaseObject obj in document.DocumentGroup.BaseObjectList)
+			{
+				BFoil foil = obj as BFoil;
+				if (foil == null || foil.IsSelectable)
+				{
+					continue;
+				}
+				foreach (IBaseObject foilObject in foil.BaseObjectList)
+				{
+					ISceneNode visu = (foilObject as BaseObject)?.GetVisualizationObject();
+					if (visu != null)
+					{
+						result.Add(visu);
+					}
+				}
+			}
+			ISceneNode excludedVisu = excludedObject?.GetVisualizationObject();
+			if (excludedVisu != null)
+			{
+				result.Add(excludedVisu);
+			}
+			if (excludedNodes != null)
+			{
+				foreach (ISceneNode excludedNode in excludedNodes)
+				{
+					result.Add(excludedNode);
+				}
+			}
+			return result;
+		}
+
+		/// <summary>
 		/// The height of the highest hit of a vertical ray from the given height down on the
 		/// nodes (or, without nodes, on the scene).
 		/// </summary>

@@ -1913,6 +1913,20 @@ namespace Torvolio.CyCore
         /// </summary>
         /// <param name="dataObject"></param>
         /// <returns></returns>
+        /// <summary>
+        /// Inserts an item into the menu at the given index ("-" makes a separator) and returns it.
+        /// </summary>
+        public static MenuItem ContextMenuAddItem(Menu menu, string text, EventHandler click, EventHandler select, EventHandler popup,
+            Shortcut shortcut, bool enabled, int index)
+        {
+            MenuItem item = new MenuItem(text, click, shortcut);
+            if (select != null) item.Select += select;
+            if (popup != null) item.Popup += popup;
+            item.Enabled = enabled;
+            menu.MenuItems.Add(Math.Min(Math.Max(index, 0), menu.MenuItems.Count), item);
+            return item;
+        }
+
         public static string GetDragDropFileName(IDataObject dataObject)
         {
             if (dataObject == null)

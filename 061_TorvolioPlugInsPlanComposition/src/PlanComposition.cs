@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.PlanComposition
 			categoryToolsData.CategoryTools.Add(tt);
 
             // add the category ribbon
-			plugInHost.CategoryAddTools((object)categoryToolsData, (object)ApplicationRibbonTabs.Apps, CyCore.LayoutRibbonGroups.Apps.ToString());
+			plugInHost.CategoryAddTools(categoryToolsData, ApplicationRibbonTabs.Layout, CyCore.LayoutRibbonGroups.Apps.ToString());
 
             // help file
             helpFilePath = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
@@ -379,7 +379,7 @@ namespace Torvolio.PlugIns.PlanComposition
                 Plan.BViewPlan viewFoil = new Plan.BViewPlan(null, document, viewProps.ObjectName, new WorkingPlane(viewProps.ObjectName), viewFoilProps);
 				
 				// add to doc
-				Torvolio.CyCore.Application.DocManager.NewCustomView(document,viewMan,viewFoil,ResourceHelper.LoadIcon("symPlanSmall",16,16),null);
+				Torvolio.CyCore.Application.DocManager.NewCustomView(document,viewMan,viewFoil,ResourceHelper.LoadIcon("symPlanSmall",16,16));
 				ret = viewFoil.View;
 
                 // visibilities

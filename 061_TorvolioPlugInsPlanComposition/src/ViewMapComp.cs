@@ -1,6 +1,5 @@
 using System;
 
-using Torvolio.CaltaRa.ConstrGeo;
 using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -341,7 +340,7 @@ namespace Torvolio.PlugIns.PlanComposition {
          } catch { }
       }
 
-      public override void OnMouseUp(object sender, System.Windows.Forms.MouseEventArgs e, System.Windows.Forms.ContextMenuStrip contextMenu) {
+      public override void OnMouseUp(object sender, System.Windows.Forms.MouseEventArgs e, System.Windows.Forms.ContextMenu contextMenu) {
          // A middle-button pan changes the transform inside the base handler, so the world window
          // is resynced here.
          if (e.Button == System.Windows.Forms.MouseButtons.Middle)

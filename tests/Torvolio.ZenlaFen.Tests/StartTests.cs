@@ -32,7 +32,7 @@ namespace Torvolio.ZenlaFen.Tests
             using (Process program = Process.Start(start))
             {
                 var errors = program.StandardError.ReadToEndAsync();
-                bool ended = program.WaitForExit(240000);
+                bool ended = program.WaitForExit(120000);
                 if (!ended)
                     program.Kill();
                 Assert.True(ended, "the program did not end at the registration check");
@@ -91,7 +91,7 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.True(window.IsMdiContainer);
                 Assert.True(window.Visible);
 
-                UltraToolbarsManager toolbars = controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 Assert.True(toolbars.Toolbars.Exists("MainMenubar"));
                 PopupMenuTool fileMenu = (PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["FileMenu"];
                 Assert.True(fileMenu.Tools.Exists("New"));
@@ -99,11 +99,13 @@ namespace Torvolio.ZenlaFen.Tests
 
                 Assert.NotEmpty(controls.OfType<UltraStatusBar>().Single().Panels);
                 Assert.True(controls.OfType<Catalog>().Single().Visible);
-                Assert.True(controls.OfType<DocumentViewer>().Single().Visible);
+                DocumentViewer documents = controls.OfType<DocumentViewer>().Single();
 
                 window.InvokeToolClickEvent("New");
                 System.Windows.Forms.Application.DoEvents();
 
+                // File/New brings the document viewer's panel to the front.
+                Assert.True(documents.Visible);
                 View2D view = Assert.Single(window.MdiChildren.OfType<View2D>());
                 Assert.True(view.Visible);
                 Assert.Same(CyApp.ActiveDocument, view.Document);

@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 						(int)(bounds.Width) - 22,
 						(int)(bounds.Height) - 22);
 
-					this.prvArrowFillProperties.FillProperties.TransformBrush(brush, dstRect, Torvolio.CyCore.Application.ActiveViewMap as ViewMap2D, new System.Drawing.Point(0,0));
+					this.prvArrowFillProperties.FillProperties.TransformBrush(brush, dstRect);
 				}
 
 				using (brush)

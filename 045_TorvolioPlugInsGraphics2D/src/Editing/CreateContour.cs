@@ -387,7 +387,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                     {
                         // Arcs are discretized with their own segment count, so the contour has
                         // that many straight pieces for every arc.
-                        Poly3 srcPoly = vM2D.WCtoViewManC(srcArc.Arc.Discretize(false, srcArc.Props2D.NumSegments, true));
+                        Poly3 srcPoly = vM2D.WCtoViewManC(srcArc.Arc.Discretize(false, srcArc.Props2D.NumSegments));
                         retPoly.Points.AddRange(srcPoly.Points);
                     }
 
@@ -418,7 +418,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                     BaseArc segArc = bObj as BaseArc;
                     if (segArc != null)
                     {
-                        Poly3 segPoly = vM2D.WCtoViewManC(segArc.Arc.Discretize(false, segArc.Props2D.NumSegments, true));
+                        Poly3 segPoly = vM2D.WCtoViewManC(segArc.Arc.Discretize(false, segArc.Props2D.NumSegments));
                         // A segment that meets the first end must end there, because its points
                         // are inserted in reverse order at the front. Index 0 is then the shared
                         // corner, which retPoly already holds, so it is skipped.
@@ -459,7 +459,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                     BaseArc segArc = bObj as BaseArc;
                     if (segArc != null)
                     {
-                        Poly3 segPoly = vM2D.WCtoViewManC(segArc.Arc.Discretize(false, segArc.Props2D.NumSegments, true));
+                        Poly3 segPoly = vM2D.WCtoViewManC(segArc.Arc.Discretize(false, segArc.Props2D.NumSegments));
                         // For appending, the segment must start at the last end. Index 0
                         // duplicates the current last point and is skipped.
                         if (segPoly.FirstPoint.NearEqual(lastPoint)) segPoly.Points.Reverse();

@@ -258,8 +258,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                 sourceObject.IsViewSpecific,
                 viewMan.ViewManCtoWC(new Vector3(lineGeoPara.p1)),
                 viewMan.ViewManCtoWC(new Vector3(lineGeoPara.p2)),
-                line.LineProps,
-                true);
+                line.LineProps);
 
             if (sourceObject.IsViewSpecific)
             {

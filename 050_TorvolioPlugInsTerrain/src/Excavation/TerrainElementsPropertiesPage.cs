@@ -398,11 +398,11 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview.BackgroundColor = Color.FromArgb(((Int32) (((Byte) (176)))), ((Int32) (((Byte) (196)))), ((Int32) (((Byte) (222)))));
       torvolioPreview.BackgroundHighColor = Color.FromArgb(((Int32) (((Byte) (0)))), ((Int32) (((Byte) (127)))), ((Int32) (((Byte) (127)))), ((Int32) (((Byte) (255)))));
       torvolioPreview.BackgroundLowColor = Color.FromArgb(((Int32) (((Byte) (0)))), ((Int32) (((Byte) (0)))), ((Int32) (((Byte) (102)))), ((Int32) (((Byte) (0)))));
-      torvolioPreview.BackgroundMode = BackgroundMode.BottomBlueToCentralGreenToTopNight;
+      torvolioPreview.BackgroundMode = BackgroundMode.GradientColors;
       torvolioPreview.BackgroundTopColor = Color.FromArgb(((Int32) (((Byte) (0)))), ((Int32) (((Byte) (0)))), ((Int32) (((Byte) (0)))), ((Int32) (((Byte) (102)))));
       torvolioPreview.BackpicURL = "";
       torvolioPreview.CurrentObject = null;
-      torvolioPreview.DisplayMode = DisplayMode.Shaded;
+      torvolioPreview.DisplayMode = DisplayMode.GouraudTextured;
       componentResourceManager.ApplyResources(torvolioPreview, "TorvolioPreview");
       torvolioPreview.DrawSnapGhost = true;
       torvolioPreview.FixedLineColor = Color.Black;
@@ -420,7 +420,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview.Ortho = false;
       torvolioPreview.PhiPsiLocked = false;
       torvolioPreview.PickRadius = 7.5D;
-      torvolioPreview.RayAntialias = AntialiasMode.Medium;
+      torvolioPreview.RayAntialias = AntialiasMode.Middle;
       torvolioPreview.ShowFaceNormals = false;
       torvolioPreview.ShowVertexNormals = false;
       torvolioPreview.SnapEditing = false;
@@ -431,7 +431,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview.SnapPointsVisible = false;
       torvolioPreview.SnapPointTransparency = 0.25D;
       torvolioPreview.SnapRadius = 0.3D;
-      torvolioPreview.SnapsOn = SnapFlags.Subpoints | SnapFlags.Edge | SnapFlags.Face | SnapFlags.Background;
+      torvolioPreview.SnapsOn = SnapFlags.SnapOnPoints | SnapFlags.SnapOnEdges | SnapFlags.SnapOnFaces;
       torvolioPreview.TextureBasePath = "";
       torvolioPreview.UIEnabled = true;
       torvolioPreview.ViewLocked = false;

@@ -282,14 +282,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.SetMaterialsAndTransforms();
 
           // file selectors
-          this.cfsSegmentCatalog.Category = CatalogCategoryType.Primitives;
-          this.cfsSegmentCatalog.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Fence];
-          this.cfsObjFile.Category = CatalogCategoryType.None;
+          this.cfsSegmentCatalog.Category = CatalogCategoryType.Railings;
+          this.cfsSegmentCatalog.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Fences];
+          this.cfsObjFile.Category = CatalogCategoryType.Objects;
           this.cfsObjFile.File = Path.Combine(GlobalConfig.CatalogPath, this.renderPostProperties.ObjFile);
-          this.cfsFinalFile.Category = CatalogCategoryType.None;
+          this.cfsFinalFile.Category = CatalogCategoryType.Objects;
           this.cfsFinalFile.File = Path.Combine(GlobalConfig.CatalogPath, this.renderPostProperties.ObjFile);
           this.cfsSolidTexture.Category = CatalogCategoryType.Textures;
-          IORegister textureFileType = IOManager.IORegistry[CyFileType.Bitmap];
+          IORegister textureFileType = IOManager.IORegistry[CyFileType.Image];
           this.cfsSolidTexture.File = textureFileType.DefaultPaths.GetAbsolutePath(@"*\5_mtextur\mtextur_Metalle\mtextur_10128.png");
         }
         finally
@@ -312,10 +312,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         switch (this.activeSegment.Filling.FillingType)
         {
-          case FillingType.VerticalBars:
+          case FillingType.Vertical:
             this.tabFenceType.SelectTab(this.pageV);
             break;
-          case FillingType.HorizontalBars:
+          case FillingType.Horizontal:
             this.tabFenceType.SelectTab(this.pageH);
             break;
           case FillingType.Solid:
@@ -323,7 +323,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             break;
         }
 
-        if (this.renderPostProperties.PlaneType == PathPlaneType.Terrain)
+        if (this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain)
           this.optHFrameUpright.Enabled = false;
 
         this.chkUserChanged.Enabled = this.renderPostProperties.UserChanged;
@@ -383,7 +383,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       this.ctlVFrameProfile.Initialize((IProfileObjectProvider)this.activeSegment.Filling, Resources.Strings.strFrameProfile, false);
       this.ctlConnectorProfile.Initialize(this.activeSegment.Handrail.ConnectorProfile, this.activeSegment.Handrail.ConnectorProfileType, this.activeSegment.Handrail.ConnectorProfileFile, Resources.Strings.strConnectorProfile, false);
       this.ctlHandrailProfile.Initialize(this.activeSegment.Handrail.Profile, this.activeSegment.Handrail.ProfileType, "", Resources.Strings.strHandrailProfile, false);
-      if (this.renderPostProperties.PlaneType == PathPlaneType.Terrain)
+      if (this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain)
         this.pageFrameProfiles.Visible = false;
       this.ctlPoleProfile.Initialize((IProfileObjectProvider)this.activeSegment.Pole, "", false);
       this.ctlSolidFrameProfile.Initialize((IProfileObjectProvider)this.activeSegment.Filling, Resources.Strings.strFrameProfile, false);
@@ -417,19 +417,19 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                                      && this.activeSegment.UserChanged;
         this.chkUserChanged.Checked = this.renderPostProperties.UserChanged;
 
-        this.chkNonPlanar.Checked = this.renderPostProperties.PlaneType != PathPlaneType.Plane;
-        this.chkInclined.Checked = this.renderPostProperties.PlaneType == PathPlaneType.Inclined;
+        this.chkNonPlanar.Checked = this.renderPostProperties.PlaneType != PathPlaneType.Horizontal;
+        this.chkInclined.Checked = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrainTopPlanar;
 
         this.chkBase.Checked = this.activeSegment.Pole.WithBase;
         this.nedPoleBaseZ.Value = this.activeSegment.Pole.BaseSize.z;
         this.nedPoleBaseY.Value = this.activeSegment.Pole.BaseSize.y;
         this.nedPoleBaseX.Value = this.activeSegment.Pole.BaseSize.x;
-        this.optBaseElliptic.Checked = this.activeSegment.Pole.BaseType == ProfileType.Elliptic;
-        this.optBaseRectangular.Checked = this.activeSegment.Pole.BaseType == ProfileType.Rectangular;
+        this.optBaseElliptic.Checked = this.activeSegment.Pole.BaseType == ProfileType.Circle;
+        this.optBaseRectangular.Checked = this.activeSegment.Pole.BaseType == ProfileType.Rect;
 
-        this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.VerticalBars;
-        this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.HorizontalBars;
-        this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Matrix;
+        this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.Vertical;
+        this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.Horizontal;
+        this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Grid;
         this.optTypeSolid.Checked = this.activeSegment.Filling.FillingType == FillingType.Solid;
 
         this.chkSolidFastener.Checked
@@ -442,9 +442,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedDistance.Value = this.renderPostProperties.Distance;
         this.nedDistanceToLevel.Value = this.renderPostProperties.DistanceToLevel;
         this.chkHandrail.Checked = this.renderPostProperties.WithHandrail;
-        this.chkPoleProtruding.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.Protruding);
-        this.chkHexagons.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.Hexagonal);
-        this.chkPoleOnly.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.PoleOnly);
+        this.chkPoleProtruding.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.WithPoles);
+        this.chkHexagons.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.AtBeginning);
+        this.chkPoleOnly.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.AtEnd);
 
         this.nedSolidOffsetX.Value = this.activeSegment.Filling.SolidFilling.Offset.x;
         this.nedSolidOffsetY.Value = this.activeSegment.Filling.SolidFilling.Offset.y;
@@ -458,11 +458,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                                             - this.activeSegment.Filling.SolidFilling.Offset.y;
 
         this.optSolidFrameMirrored.Checked
-          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Mirrored;
+          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Default;
         this.optSolidFrameStandard.Checked
-          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Standard;
+          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Simple;
         this.optSolidFrameUpright.Checked
-          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright;
+          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame;
 
         this.chkSolidFollowTerrain.Checked = this.activeSegment.Filling.SolidFilling.BottomCrossbarFollowTerrain;
 
@@ -473,9 +473,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedVBarOffsetX.Value = verticalBars.Offset.x;
         this.nedVBarOffsetY.Value = verticalBars.Offset.y;
         this.nedVBarDistance.Value = verticalBars.Distance;
-        this.optVFrameMirrored.Checked = verticalBars.FrameLayout == FrameType.Mirrored;
-        this.optVFrameStandard.Checked = verticalBars.FrameLayout == FrameType.Standard;
-        this.optVFrameUpright.Checked = verticalBars.FrameLayout == FrameType.Upright;
+        this.optVFrameMirrored.Checked = verticalBars.FrameLayout == FrameType.Default;
+        this.optVFrameStandard.Checked = verticalBars.FrameLayout == FrameType.Simple;
+        this.optVFrameUpright.Checked = verticalBars.FrameLayout == FrameType.Frame;
         this.chkVOffsetX.Checked = verticalBars.WithOffsetX;
         this.chkVOffsetY.Checked = verticalBars.WithOffsetY;
         this.chkVBarAverage.Checked = verticalBars.Average;
@@ -483,7 +483,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.optVBarDistance.Checked = !this.optVBarCount.Checked;
         this.nedVFastenerHeight.Value = verticalBars.FastenerHeight;
         this.chkVFollowTerrain.Checked = verticalBars.BottomCrossbarFollowTerrain
-                                         && horizontalBars.FrameLayout == FrameType.Mirrored;
+                                         && horizontalBars.FrameLayout == FrameType.Default;
 
         this.chkHFastener.Checked = horizontalBars.WithFastener;
         this.chkHBarAverage.Checked = horizontalBars.Average;
@@ -496,9 +496,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedHFastenerHeight.Value = horizontalBars.FastenerHeight;
         this.nedHBarOverhangEnd.Value = horizontalBars.BarOverhang[1];
         this.nedHBarOverhangStart.Value = horizontalBars.BarOverhang[0];
-        this.optHFrameMirrored.Checked = horizontalBars.FrameLayout == FrameType.Mirrored;
-        this.optHFrameStandard.Checked = horizontalBars.FrameLayout == FrameType.Standard;
-        this.optHFrameUpright.Checked = horizontalBars.FrameLayout == FrameType.Upright;
+        this.optHFrameMirrored.Checked = horizontalBars.FrameLayout == FrameType.Default;
+        this.optHFrameStandard.Checked = horizontalBars.FrameLayout == FrameType.Simple;
+        this.optHFrameUpright.Checked = horizontalBars.FrameLayout == FrameType.Frame;
         this.chkHOffsetX.Checked = horizontalBars.WithOffsetX;
         this.chkHFollowTerrain.Checked = horizontalBars.BottomCrossbarFollowTerrain;
 
@@ -507,7 +507,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.optWithoutConnector.Checked = !this.activeSegment.Handrail.WithConnector;
         this.chkUseObject3D.Checked = this.renderPostProperties.UseSegmentObject3D;
 
-        bool notMatrix = !(this.activeSegment.Filling.FillingType == FillingType.Matrix);
+        bool notMatrix = !(this.activeSegment.Filling.FillingType == FillingType.Grid);
         this.chkVOffsetY.Enabled = notMatrix;
         this.chkVBarOffsetTop.Enabled = notMatrix;
         this.chkVOffsetX.Enabled = notMatrix;
@@ -529,17 +529,17 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.renderPostProperties.DistanceToLevel = this.nedDistanceToLevel.Value;
         this.renderPostProperties.Height = this.nedSegmentHeight.Value;
         this.renderPostProperties.PlaneType = this.chkNonPlanar.Checked
-                                    ? (this.chkInclined.Checked ? PathPlaneType.Inclined : PathPlaneType.Terrain)
-                                    : PathPlaneType.Plane;
+                                    ? (this.chkInclined.Checked ? PathPlaneType.FollowTerrainTopPlanar : PathPlaneType.FollowTerrain)
+                                    : PathPlaneType.Horizontal;
         if ((this.activeSegment != this.renderPostProperties.DefaultSegment))
         {
           this.activeSegment.UserChanged = this.chkUncomplete.Checked;
         }
-        this.renderPostProperties.PoleOptions = this.chkPoleProtruding.Checked ? PoleSettings.Protruding : PoleSettings.None;
+        this.renderPostProperties.PoleOptions = this.chkPoleProtruding.Checked ? PoleSettings.WithPoles : (PoleSettings)0;
         if (this.chkHexagons.Checked)
-          this.renderPostProperties.PoleOptions |= PoleSettings.Hexagonal;
+          this.renderPostProperties.PoleOptions |= PoleSettings.AtBeginning;
         if (this.chkPoleOnly.Checked)
-          this.renderPostProperties.PoleOptions |= PoleSettings.PoleOnly;
+          this.renderPostProperties.PoleOptions |= PoleSettings.AtEnd;
 
         this.renderPostProperties.AverageSegmentLength = this.chkAverage.Checked;
         this.renderPostProperties.UseNextLargestSegSize = this.optUseNextLargest.Checked;
@@ -551,15 +551,15 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         if (this.optTypeVertical.Checked)
         {
-          this.activeSegment.Filling.FillingType = FillingType.VerticalBars;
+          this.activeSegment.Filling.FillingType = FillingType.Vertical;
         }
         else if (this.optTypeHorizontal.Checked)
         {
-          this.activeSegment.Filling.FillingType = FillingType.HorizontalBars;
+          this.activeSegment.Filling.FillingType = FillingType.Horizontal;
         }
         else if (this.optTypeGrid.Checked)
         {
-          this.activeSegment.Filling.FillingType = FillingType.Matrix;
+          this.activeSegment.Filling.FillingType = FillingType.Grid;
         }
         else
         {
@@ -569,13 +569,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.activeSegment.Filling.SolidFilling.FastenerLayout = this.chkSolidFastener.Checked
                                                                      ? (this.activeSegment.Filling.
                                                                           SolidFilling.FrameLayout
-                                                                        == FrameType.Upright
-                                                                          ? FastenerType.Standard
+                                                                        == FrameType.Frame
+                                                                          ? FastenerType.Vertical
                                                                           : FastenerType.None)
                                                                      : (this.activeSegment.Filling
                                                                           .SolidFilling.FrameLayout ==
-                                                                        FrameType.Mirrored
-                                                                          ? FastenerType.Standard
+                                                                        FrameType.Default
+                                                                          ? FastenerType.Vertical
                                                                           : FastenerType.None);
 
         this.activeSegment.Filling.SolidFilling.Offset.x = this.nedSolidOffsetX.Value;
@@ -583,14 +583,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.activeSegment.Filling.SolidFilling.Offset.z = this.nedSolidOffsetZ.Value;
         this.activeSegment.Filling.SolidFilling.FrameOffset.y = this.nedSolidFrameOffsetY.Value;
         this.activeSegment.Filling.SolidFilling.FrameOffset.z = this.nedSolidFrameOffsetZ.Value;
-        this.activeSegment.Filling.SolidFilling.FrameLayout = this.optSolidFrameMirrored.Checked ? FrameType.Mirrored : (this.optSolidFrameStandard.Checked ? FrameType.Standard : FrameType.Upright);
+        this.activeSegment.Filling.SolidFilling.FrameLayout = this.optSolidFrameMirrored.Checked ? FrameType.Default : (this.optSolidFrameStandard.Checked ? FrameType.Simple : FrameType.Frame);
         this.activeSegment.Filling.SolidFilling.Size.y = this.nedSolidThickness.Value;
         this.activeSegment.Filling.SolidFilling.FillingFromTexture = this.chkSolidFromTexture.Checked;
         this.activeSegment.Filling.SolidFilling.Texture = this.cfsSolidTexture.File;
         this.activeSegment.Filling.SolidFilling.BottomCrossbarFollowTerrain = this.chkSolidFollowTerrain.Checked;
 
         horizontalBars.WithFastener = this.chkHFastener.Checked;
-        horizontalBars.FrameLayout = this.optHFrameStandard.Checked ? FrameType.Standard : (this.optHFrameMirrored.Checked ? FrameType.Mirrored : FrameType.Upright);
+        horizontalBars.FrameLayout = this.optHFrameStandard.Checked ? FrameType.Simple : (this.optHFrameMirrored.Checked ? FrameType.Default : FrameType.Frame);
         horizontalBars.Average = this.chkHBarAverage.Checked;
         horizontalBars.WithOffsetX = this.chkHOffsetX.Checked;
         horizontalBars.Offset.x = this.nedHBarOffsetX.Value;
@@ -604,7 +604,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         // v bars
         verticalBars.WithFastener = this.chkVFastener.Checked;
-        verticalBars.FrameLayout = this.optVFrameMirrored.Checked ? FrameType.Mirrored : (this.optVFrameUpright.Checked ? FrameType.Upright : FrameType.Standard);
+        verticalBars.FrameLayout = this.optVFrameMirrored.Checked ? FrameType.Default : (this.optVFrameUpright.Checked ? FrameType.Frame : FrameType.Simple);
         verticalBars.Average = this.chkVBarAverage.Checked;
         verticalBars.WithOffsetX = this.chkVOffsetX.Checked;
         verticalBars.WithOffsetY = this.chkVOffsetY.Checked;
@@ -632,7 +632,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           {
             this.activeSegment.Pole.Size.z += prevHandrailHeight
                                               - this.activeSegment.Handrail.Height;
-            this.activeSegment.Filling.Size += prevHandrailHeight
+            this.activeSegment.Filling.Size.z += prevHandrailHeight
                                                - this.activeSegment.Handrail.Height;
             this.activeSegment.Handrail.Position.z = this.activeSegment.Pole.Size.z;
           }
@@ -642,8 +642,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.activeSegment.Pole.BaseSize.z = this.nedPoleBaseZ.Value;
         this.activeSegment.Pole.BaseSize.y = this.nedPoleBaseY.Value;
         this.activeSegment.Pole.BaseSize.x = this.nedPoleBaseX.Value;
-        this.activeSegment.Pole.BaseType = this.optBaseElliptic.Checked ? ProfileType.Elliptic
-                                                                        : (this.optBaseRectangular.Checked ? ProfileType.Rectangular : ProfileType.Hexagonal);
+        this.activeSegment.Pole.BaseType = this.optBaseElliptic.Checked ? ProfileType.Circle
+                                                                        : (this.optBaseRectangular.Checked ? ProfileType.Rect : ProfileType.Profile2);
 
         this.tfsTextureTransformSegment.Enabled = true;
 
@@ -667,10 +667,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
       this.pageFast.Enabled = !this.chkUseObject3D.Checked;
       this.pageCurrentSegment.Enabled = !this.chkUseObject3D.Checked;
-      this.nedVBarOffsetX.Enabled = this.chkVOffsetX.Checked && verticalBars.FrameLayout == FrameType.Upright;
-      this.chkVOffsetX.Enabled = verticalBars.FrameLayout == FrameType.Upright;
+      this.nedVBarOffsetX.Enabled = this.chkVOffsetX.Checked && verticalBars.FrameLayout == FrameType.Frame;
+      this.chkVOffsetX.Enabled = verticalBars.FrameLayout == FrameType.Frame;
       this.nedVBarOffsetY.Enabled = this.chkVOffsetY.Checked;
-      this.chkVFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Terrain && verticalBars.FrameLayout == FrameType.Mirrored;
+      this.chkVFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain && verticalBars.FrameLayout == FrameType.Default;
       this.chkNonPlanar.Enabled = !this.renderPostProperties.UserChanged;
       this.chkInclined.Enabled = !this.renderPostProperties.UserChanged && this.chkNonPlanar.Checked;
       this.chkAverage.Enabled = !this.chkUserChanged.Checked;
@@ -681,14 +681,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
       this.nedHBarCount.Value = horizontalBars.BarsCount;
       this.nedHBarCount.Enabled = horizontalBars.BarPositions.Count > 0;
-      this.nedHBarOffsetZ.Enabled = horizontalBars.FrameLayout != FrameType.Standard || this.activeSegment.Filling.FillingType == FillingType.Matrix;
+      this.nedHBarOffsetZ.Enabled = horizontalBars.FrameLayout != FrameType.Simple || this.activeSegment.Filling.FillingType == FillingType.Grid;
       this.nedHBarAverageDistance.Value = horizontalBars.AverageDistance;
       this.nedHBarDistance.Value = horizontalBars.Distance;
       this.nedHFastenerHeight.Enabled = this.chkHFastener.Checked;
-      this.chkHFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Terrain && horizontalBars.FrameLayout == FrameType.Mirrored;
+      this.chkHFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain && horizontalBars.FrameLayout == FrameType.Default;
       this.chkHexagons.Enabled = !this.chkUseObject3D.Checked;
       this.chkPoleOnly.Enabled = !this.chkUseObject3D.Checked;
-      this.nedHBarOverhangEnd.Enabled = horizontalBars.FrameLayout != FrameType.Standard;
+      this.nedHBarOverhangEnd.Enabled = horizontalBars.FrameLayout != FrameType.Simple;
       this.nedHBarCount.Enabled = this.optHBarCount.Checked;
       this.nedHBarDistance.Enabled = this.optHBarDistance.Checked;
 
@@ -702,36 +702,36 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       this.nedVBarCount.Enabled = !this.optVBarDistance.Checked;
       this.nedVFastenerHeight.Enabled = this.chkVFastener.Checked;
 
-      this.chkSolidFastener.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright;
-      this.nedSolidOffsetX.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout != FrameType.Standard;
-      this.nedSolidOffsetZ.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright);
-      this.nedSolidOffsetY.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright);
+      this.chkSolidFastener.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame;
+      this.nedSolidOffsetX.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout != FrameType.Simple;
+      this.nedSolidOffsetZ.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame);
+      this.nedSolidOffsetY.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame);
       this.cfsSolidTexture.Enabled = this.chkSolidFromTexture.Checked;
-      this.chkSolidFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Terrain && horizontalBars.FrameLayout == FrameType.Mirrored;
-      this.grpSolidFrame.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright;
-      this.chkVFastener.Enabled = verticalBars.FrameLayout == FrameType.Upright;
-      this.chkHFastener.Enabled = horizontalBars.FrameLayout == FrameType.Upright;
+      this.chkSolidFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain && horizontalBars.FrameLayout == FrameType.Default;
+      this.grpSolidFrame.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame;
+      this.chkVFastener.Enabled = verticalBars.FrameLayout == FrameType.Frame;
+      this.chkHFastener.Enabled = horizontalBars.FrameLayout == FrameType.Frame;
 
-      this.grpPole.Enabled = !(this.activeSegment.Pole.ProfileType == ProfileType.Extruded);
+      this.grpPole.Enabled = !(this.activeSegment.Pole.ProfileType == ProfileType.Object3D);
       this.plBase.Enabled = this.chkBase.Checked;
-      this.lblPoleBaseZ.Text = this.activeSegment.Pole.FixedAtWall ? Torvolio.CyCore.Resources.Strings.strLength : Torvolio.CyCore.Resources.Strings.strHeight;
-      this.lblPoleBaseY.Text = this.activeSegment.Pole.FixedAtWall ? Torvolio.CyCore.Resources.Strings.strHeight : Torvolio.CyCore.Resources.Strings.strWidth;
-      this.lblPoleBaseX.Text = this.activeSegment.Pole.FixedAtWall ? Torvolio.CyCore.Resources.Strings.strWidth : Torvolio.CyCore.Resources.Strings.strLength;
+      this.lblPoleBaseZ.Text = this.activeSegment.Pole.FixedAtWall ? Resources.Strings.strLength : Resources.Strings.strHeight;
+      this.lblPoleBaseY.Text = this.activeSegment.Pole.FixedAtWall ? Resources.Strings.strHeight : Resources.Strings.strWidth;
+      this.lblPoleBaseX.Text = this.activeSegment.Pole.FixedAtWall ? Resources.Strings.strWidth : Resources.Strings.strLength;
       this.lblSolidBottomDistance.Text =
-        this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright
+        this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame
           ? Resources.Strings.strDistanceFrameBottom
           : Resources.Strings.strDistanceBottom;
-      this.lblSolidTopDistance.Text = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright
+      this.lblSolidTopDistance.Text = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame
                            ? Resources.Strings.strDistanceFrameHandrail
                            : Resources.Strings.strDistanceHandrail;
       this.grpHandrail.Enabled = this.renderPostProperties.WithHandrail;
       this.ctlHandrailProfile.Enabled = this.renderPostProperties.WithHandrail;
       this.ctlConnectorProfile.Enabled = this.renderPostProperties.WithHandrail;
-      this.chkHandrail.Enabled = !(this.renderPostProperties.PlaneType == PathPlaneType.Terrain);
+      this.chkHandrail.Enabled = !(this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain);
 
       switch (this.activeSegment.Filling.FillingType)
       {
-        case FillingType.Matrix:
+        case FillingType.Grid:
           this.pageH.Enabled = true;
           this.pageV.Enabled = true;
           this.pageSolid.Enabled = false;
@@ -745,13 +745,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.grpHProfiles.Enabled = true;
           this.ctlHBarProfile.Enabled = true;
           this.ctlHFrameProfile.Enabled = true;
-          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
+          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
           this.optHFrameMirrored.Enabled = true;
-          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
+          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
           this.grpHProfiles.Enabled = true;
           this.grpSolidFrame.Enabled = false;
           break;
-        case FillingType.HorizontalBars:
+        case FillingType.Horizontal:
           this.ctlVFrameProfile.Enabled = false;
           this.ctlVBarProfile.Enabled = false;
           this.grpBars.Enabled = false;
@@ -768,11 +768,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.grpHProfiles.Enabled = true;
           this.ctlHBarProfile.Enabled = true;
           this.ctlHFrameProfile.Enabled = true;
-          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
+          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
           this.optHFrameMirrored.Enabled = true;
-          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
+          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
           break;
-        case FillingType.VerticalBars:
+        case FillingType.Vertical:
           this.grpHProfiles.Enabled = false;
           this.ctlHBarProfile.Enabled = false;
           this.ctlHFrameProfile.Enabled = false;
@@ -816,8 +816,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           break;
       }
 
-      this.chkTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.HorizontalBars;
-      this.chkTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.VerticalBars;
+      this.chkTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.Horizontal;
+      this.chkTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.Vertical;
       this.chkTypeSolid.Checked = this.activeSegment.Filling.FillingType == FillingType.Solid;
       this.chkTypeHorizontal.Enabled = !this.chkTypeHorizontal.Checked;
       this.chkTypeVertical.Enabled = !this.chkTypeVertical.Checked;
@@ -906,12 +906,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       if (sender == this.chkTypeHorizontal
           && this.chkTypeHorizontal.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.HorizontalBars;
+        this.activeSegment.Filling.FillingType = FillingType.Horizontal;
       }
       else if (sender == this.chkTypeVertical
                && this.chkTypeVertical.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.VerticalBars;
+        this.activeSegment.Filling.FillingType = FillingType.Vertical;
       }
       else if (sender == this.chkTypeSolid
                && this.chkTypeSolid.Checked)
@@ -921,12 +921,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       else if (sender == this.optTypeHorizontal
                && this.optTypeHorizontal.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.HorizontalBars;
+        this.activeSegment.Filling.FillingType = FillingType.Horizontal;
       }
       else if (sender == this.optTypeVertical
                && this.optTypeVertical.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.VerticalBars;
+        this.activeSegment.Filling.FillingType = FillingType.Vertical;
       }
       else if (sender == this.optTypeSolid
                && this.optTypeSolid.Checked)
@@ -936,12 +936,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       else if (sender == this.optTypeGrid
                && this.optTypeGrid.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.Matrix;
+        this.activeSegment.Filling.FillingType = FillingType.Grid;
       }
-      this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.HorizontalBars;
+      this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.Horizontal;
       this.optTypeSolid.Checked = this.activeSegment.Filling.FillingType == FillingType.Solid;
-      this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.VerticalBars;
-      this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Matrix;
+      this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.Vertical;
+      this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Grid;
 
       if (sender == this.chkSolidFromTexture)
       {
@@ -979,7 +979,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       {
         Vector3 wallSize = new Vector3(this.activeSegment.Width, this.activeSegment.Depth,
                                        this.activeSegment.Height);
-        wallSize -= this.activeSegment.Pole.Size.x * 2;
+        wallSize.x -= this.activeSegment.Pole.Size.x * 2;
         this.activeSegment.Filling.Size.x = wallSize.x;
         this.activeSegment.Filling.SolidFilling.Size.x = wallSize.x;
       }
@@ -1006,7 +1006,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     {
       if (sender == this.ctlHBarProfile)
       {
-        double z = this.activeSegment.Filling.HorizontalGrid.FrameLayout == FrameType.Standard
+        double z = this.activeSegment.Filling.HorizontalGrid.FrameLayout == FrameType.Simple
                    && this.renderPostProperties.WithHandrail
                    && this.activeSegment.Handrail.WithConnector
                      ? this.activeSegment.Handrail.OffsetZ
@@ -1024,7 +1024,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.ctlVBarProfile.ChangeFile,
           new Line3(Vector3.zeroVector,
                     new Vector3(this.activeSegment.Filling.VerticalGrid.Size.x
-                                + (this.renderPostProperties.PoleOptions == PoleSettings.Protruding
+                                + (this.renderPostProperties.PoleOptions == PoleSettings.WithPoles
                                      ? this.activeSegment.Pole.Width
                                      : 0), 0, 0)),
           0,
@@ -1036,7 +1036,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
     private void OnSSpointPlateTypeChanged(object sender, EventArgs e)
     {
-      if (this.activeSegment.Pole.ProfileType == ProfileType.Extruded)
+      if (this.activeSegment.Pole.ProfileType == ProfileType.Object3D)
       {
         this.activeSegment.Pole.LoadPoleNode(this.activeSegment.SegmentLine, false);
       }
@@ -1055,8 +1055,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       horizontalBars.Average = this.chkHBarAverage.Checked;
       if (this.optHBarDistance.Checked)
         horizontalBars.Distance = this.nedHBarDistance.Value;
-      if (this.activeSegment.Filling.FillingType == FillingType.Matrix
-          || this.activeSegment.Filling.FillingType == FillingType.HorizontalBars)
+      if (this.activeSegment.Filling.FillingType == FillingType.Grid
+          || this.activeSegment.Filling.FillingType == FillingType.Horizontal)
         horizontalBars.RebuildBars();
 
       RailingBarGrid verticalBars = this.activeSegment.Filling.VerticalGrid;
@@ -1064,8 +1064,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       verticalBars.BarsCount = (int)(this.optVBarCount.Checked ? this.nedVBarCount.Value : -1);
       if (this.optVBarDistance.Checked)
         verticalBars.Distance = this.nedVBarDistance.Value;
-      if (this.activeSegment.Filling.FillingType == FillingType.Matrix
-          || this.activeSegment.Filling.FillingType == FillingType.VerticalBars)
+      if (this.activeSegment.Filling.FillingType == FillingType.Grid
+          || this.activeSegment.Filling.FillingType == FillingType.Vertical)
         verticalBars.RebuildBars();
 
       this.updatingDialogData = false;
@@ -1224,7 +1224,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     {
       bool bBrowseCatalogObjection = sender == this.btnBrowse;
 
-      CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.ObjectsD3D)
+      CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Object)
       {
         InitialFolder = new FileSystemFolder(
           Path.GetDirectoryName(Path.Combine(GlobalConfig.CatalogPath, bBrowseCatalogObjection
@@ -1244,7 +1244,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.pvwRender.ShowAll();
       }
 
-      this.renderPostProperties.FinalFile = IOManager.IORegistry[CyFileType.ObjectsD3D].DefaultPaths.GetRelativePath(this.cfsFinalFile.File);
+      this.renderPostProperties.FinalFile = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(this.cfsFinalFile.File);
     }
   }
 }

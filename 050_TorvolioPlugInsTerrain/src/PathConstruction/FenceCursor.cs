@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             }
 
             // Calculate projections for the poly to get a closed shape
-            CyUtil.Collections.BaseList<Torvolio.CyMath.Plane> projectionPlanes = new CyUtil.Collections.BaseList<Torvolio.CyMath.Plane>();
+            Torvolio.PrilaZo.Collections.BaseList<Torvolio.CyMath.Plane> projectionPlanes = new Torvolio.PrilaZo.Collections.BaseList<Torvolio.CyMath.Plane>();
 
             // One plane per edge, through the edge and an edge copy moved 0.2 sideways. The copy
             // keeps the edge's heights, and the planes are passed to the sweep.
@@ -221,7 +221,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                     cubePoly.Points.Add(firstEdge.p1);
 
                     Solid solid2 = new Solid();
-                    solid2.Sweep(new Torvolio.CyMath.Geo3D.Poly3(m_poly2), cubePoly);
+                    solid2.Sweep(new Torvolio.CyMath.Geo3D.Poly3(m_poly2), cubePoly, 0, 0, 0, 0);
 
                     cubePoly = new Torvolio.CyMath.Geo3D.Poly3();
                     cubePoly.Points.Add(new Vector3(m_paths[i - 1].p1));
@@ -270,13 +270,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 return;
 
             if (fenceToolPolygon == null) return;
-            if (fenceToolPolygon.Count <= 0) return;
+            if (fenceToolPolygon.Poly.PointCount <= 0) return;
 
             Lines3D.Clear();
 
 
             // Always projected on xy plane
-            fenceToolPolygon.ProjectedPoly = new Poly2(fenceToolPolygon.Poly, AxisType.XY);
+            fenceToolPolygon.ProjectedPoly = new Poly2(fenceToolPolygon.Poly, Util.AxisType.XY);
 
             // Create and move newly created poly to display it accordingly
             Poly2 movedPoly = fenceToolPolygon.ProjectedPoly;
@@ -335,7 +335,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             visuFaces.RemoveChildren();
 
             // Without the default drawing flags, the preview stays cleared.
-            if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.Default)) return;
+            if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCursor3D)) return;
 
             DrawCrosswire3D(point);
 

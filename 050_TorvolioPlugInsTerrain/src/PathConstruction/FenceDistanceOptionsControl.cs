@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         private void btnDefault_Click(object sender, EventArgs e)
         {
             string configCategoryFreeRoofOptions;
-            configCategoryFreeRoofOptions = GlobalConfig.GetCategoryName(CyConfigCategoryType.ToolOptions, ParentTool);
+            configCategoryFreeRoofOptions = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, ParentTool);
             CyConfigCategory objCategory = GlobalConfig.Categories[configCategoryFreeRoofOptions, true];
 
             if (objCategory != null)
@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           resources.ApplyResources(this.numDistance, "numDistance");
           this.numDistance.MinValue = -100D;
           this.numDistance.Name = "numDistance";
-          this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DistanceSigned;
+          this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
           this.numDistance.ValueChanging += new System.EventHandler(this.numDistance_ValueChanging);
           this.numDistance.ValueChanged += new System.EventHandler(this.numDistance_ValueChanged);
           // 

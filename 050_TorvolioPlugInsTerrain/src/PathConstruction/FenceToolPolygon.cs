@@ -20,6 +20,7 @@ using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Geometry;
 using Torvolio.CyVisu.Public;
 using Torvolio.Plugins.Terrain;
+using ResourceHelper = Torvolio.Plugins.Terrain.ResourceHelper;
 
 namespace Torvolio.PlugIns.Terrain.PathConstruction
 {
@@ -107,7 +108,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         #region Constructor
 
         /// <summary>
-        /// Properties come from list 1 for PathPlaneType.Location and from list 0 otherwise.
+        /// Properties come from list 1 for PathPlaneType.FollowTerrainTopPlanar and from list 0 otherwise.
         /// FenceProps is always the first entry, and a default entry is added when the list is
         /// empty.
         /// </summary>
@@ -116,7 +117,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                  foil,
                  ResourceHelper.GetString("strInsertOuterWall"),
                  null,
-                 ExclusiveMode.ByType,
+                 ExclusiveMode.Exclusive,
                  (closedPoly ? PolyType.Closed : PolyType.Open))
 
         {
@@ -124,7 +125,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
             _PathPlaneType = pathPlaneType;
 
-            adjustAtObjectFlags = SnapOnObjectFlags.Wall;
+            adjustAtObjectFlags = SnapOnObjectFlags.Edge;
 
             leaveCursor = m_LeaveCursor;
 
@@ -133,7 +134,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             FreezeDirection = showParamDialog;
 
             basePropsCollList = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseFence),
-                (int)(pathPlaneType == PathPlaneType.Location ? 1 : 0));
+                (int)(pathPlaneType == PathPlaneType.FollowTerrainTopPlanar ? 1 : 0));
 
 
             // Create default props
@@ -147,7 +148,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
             // Terrain scene node. The cursor collides with it, and TransferPoint puts it into its
             // exclusion list.
-            collider = (env.Terrain.TerrainObject.VisuObject as SceneNode);
+            collider = (env.Terrain.TerrainObject.GetVisualizationObject() as SceneNode);
 
         FenceProps = (BaseFenceProperties)basePropsCollList[0];
             cursor = new FenceCursor(this, FenceProps);
@@ -168,7 +169,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     public override Result Finish(bool aborted)
     {
       // Redraw views
-      UpdateAllViews(ViewUpdateReason.GeometryChanged);
+      UpdateAllViews(ViewUpdateReason.InvalidateView);
 
       // Regular Finish
       Result res = base.Finish(aborted);
@@ -363,7 +364,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         #region Overrides
         public override void UpdateAllViews(ViewUpdateReason reason)
         {
-            if (reason == ViewUpdateReason.FastGeometryChanged)
+            if (reason == ViewUpdateReason.ReplaceCursor)
             {
                 // Update extended cursor
                 FenceCursor fenceCursor = cursor as FenceCursor;
@@ -468,7 +469,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           double actualOffset = (props.Distance - this.distance);
 
           // Copy variable
-          m_projectedPoly = new Poly2(Poly, AxisType.XY);
+          m_projectedPoly = new Poly2(Poly, Util.AxisType.XY);
 
           // Ensure the railing path is correctly calculated
           m_projectedPoly.MoveEdgesParallel(distance + ((distance < 0) ? 0 : 0));
@@ -477,20 +478,20 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
           // For Location paths, the handrail height is added to the pole size and the filling
           // frame is set to void. A pole of 1.0 with a handrail of 0.1 becomes 1.1.
-          if (_PathPlaneType == PathPlaneType.Location)
+          if (_PathPlaneType == PathPlaneType.FollowTerrainTopPlanar)
           {
             if (props.WithHandrail == true)
             {
               props.WithHandrail = false;
 
               RailingPole pole = props.DefaultSegment.Pole;
-              pole.Size = pole.Size + props.DefaultSegment.Handrail.Height;
+              pole.Size.z = pole.Size.z + props.DefaultSegment.Handrail.Height;
 
               props.DefaultSegment.Filling.CreateOrUpdateGrid();
             }
 
             // Fill in whole space to simulate a solid object
-            props.DefaultSegment.Filling.HorizontalGrid.FrameLayout = FrameType.Void;
+            props.DefaultSegment.Filling.HorizontalGrid.FrameLayout = FrameType.Default;
           }
 
 
@@ -556,7 +557,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 SceneManager.DisposeSceneNode(extCursor.VisuObject);
             }
 
-            UpdateAllViews(ViewUpdateReason.ClearVisualElements);
+            UpdateAllViews(ViewUpdateReason.ClearCursor);
         }
 
 
@@ -576,7 +577,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             }
 
             // Redraw cursor
-            UpdateAllViews(ViewUpdateReason.FastGeometryChanged);
+            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
         }
     }
 }

@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			OuterWallTool outerWallTool = this.Tool as OuterWallTool;
 			if (outerWallTool == null) return;
 			ViewMap2D viewMap2D = viewMap as ViewMap2D;
-			if (outerWallTool.Count <= 0) return;
+			if (outerWallTool.Poly.PointCount <= 0) return;
 
 			// Half the width is used on each side of the axis. For example, a width of 0.3 gives
 			// 0.15 on each side.
@@ -380,7 +380,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			visuFaces.ClearGeometry();
 			visuFaces.RemoveChildren();
 
-			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.Crosswire))
+			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCrosswire3D))
 				return;
 
 			this.DrawCrosswire3D(point, null);

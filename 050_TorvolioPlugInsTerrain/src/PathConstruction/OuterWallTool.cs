@@ -15,6 +15,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     using Torvolio.CyVisu.Geometry;
     using Torvolio.CyVisu.Public;
     using Torvolio.Plugins.Terrain;
+    using ResourceHelper = Torvolio.Plugins.Terrain.ResourceHelper;
     using System;
     using System.Collections.Generic;
     using System.Linq;
@@ -42,7 +43,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         /// while drawing. The property list always gets at least one OuterWallProperties, so later
         /// casts find one.
         /// </summary>
-        public OuterWallTool(Document doc, BFoil foil, bool closedPoly, bool showParamDialog) : base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, ExclusiveMode.NonExclusive, closedPoly ? PolyType.Regular : PolyType.Linestrip)
+        public OuterWallTool(Document doc, BFoil foil, bool closedPoly, bool showParamDialog) : base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, ExclusiveMode.Nestable, closedPoly ? PolyType.Closed : PolyType.Open)
         {
             this.preSetProfile = showParamDialog;
             this.adjustAtObjectFlags = SnapOnObjectFlags.All;
@@ -57,7 +58,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             this.planes = new List<Plane>();
             this.OuterWallProps = this.basePropertiesList.GetTypedObject(typeof(OuterWallProperties)) as OuterWallProperties;
             BEnvironment environment = AECManager.GetEnvironment(base.Document);
-            this.nullScene = environment.Terrain.TerrainObject.VisuObject as SceneNode;
+            this.nullScene = environment.Terrain.TerrainObject.GetVisualizationObject() as SceneNode;
             base.cursor = new OuterWallCursor(this, this.basePropertiesList);
         }
 
@@ -83,7 +84,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         /// </summary>
         public override Result Finish(bool aborted)
         {
-            this.UpdateAllViews(ViewUpdateReason.Force);
+            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
             Result result = base.Finish(aborted);
             if (!aborted)
             {
@@ -198,7 +199,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         public override void UpdateAllViews(ViewUpdateReason reason)
         {
-            if (reason == ViewUpdateReason.MoveCursor)
+            if (reason == ViewUpdateReason.ReplaceCursor)
             {
                 OuterWallCursor cursor = base.cursor as OuterWallCursor;
                 if (cursor != null)
@@ -328,13 +329,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         {
             base.OnDeactivate(result);
             OuterWallCursor cursor = base.cursor as OuterWallCursor;
-            if ((cursor != null) && (cursor.line != null))
+            if ((cursor != null) && (cursor.VisuObject != null))
             {
-                cursor.line.Lines3D.Clear();
-                cursor.line.RemoveChildren();
-                SceneManager.DisposeSceneNode(cursor.line);
+                cursor.VisuObject.Lines3D.Clear();
+                cursor.VisuObject.RemoveChildren();
+                SceneManager.DisposeSceneNode(cursor.VisuObject);
             }
-            this.UpdateAllViews(ViewUpdateReason.DeactivateTool);
+            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
         }
 
         /// <summary>
@@ -347,7 +348,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             {
                 this.mode = InputMode.Axis;
             }
-            this.UpdateAllViews(ViewUpdateReason.MoveCursor);
+            this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
         }
 
         public InputMode Mode
@@ -363,6 +364,23 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         public OuterWall AffectedWall { get; set; }
 
         public double CurrentWallSideLength { get; set; }
+
+        /// <summary>
+        /// The plan distance from the last point of the wall to the cursor (0 before the first
+        /// point).
+        /// </summary>
+        public double CurrentDistance
+        {
+            get { return this.Poly.PointCount > 0 ? new Vector2(this.Poly.Points[this.Poly.PointCount - 1]).GetDistanceTo(new Vector2(this.CurrentPoint)) : 0.0; }
+        }
+
+        /// <summary>
+        /// The scene node of the terrain that the wall follows.
+        /// </summary>
+        internal SceneNode VisuObject
+        {
+            get { return this.nullScene; }
+        }
 
         internal SceneNode NullScene
         {

@@ -11,6 +11,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.Plugins.Terrain;
+    using ResourceHelper = Torvolio.Plugins.Terrain.ResourceHelper;
     using System;
     using System.Linq;
     using System.Linq.Expressions;
@@ -25,7 +26,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     {
         private readonly BasePropertiesCollList basePropertiesList;
 
-        public OuterWallToolPolygon(Document doc, BFoil foil, string undoText, CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Regular)
+        public OuterWallToolPolygon(Document doc, BFoil foil, string undoText, CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Closed)
         {
             base.restrictToWorkingPlane = false;
             this.basePropertiesList = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BEstate), 0);

@@ -25,6 +25,7 @@ using Torvolio.CyCore.Tools;
 using Torvolio.Plugins.Terrain;
 
 using System.Windows.Forms;
+using ResourceHelper = Torvolio.Plugins.Terrain.ResourceHelper;
 
 #endregion
 
@@ -45,7 +46,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		#region Constructors
 
 		public OuterWallToolSpline(Document doc, BFoil foil)
-			: base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, Tool.ExclusiveMode.WindowsMouseEvents, ToolPolygon.PolyType.Polyline)
+			: base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Polyline)
 		{
 			// Reuses the OuterWall properties already registered, so the wall gets the settings
 			// last edited; only when none exist are fresh defaults read.

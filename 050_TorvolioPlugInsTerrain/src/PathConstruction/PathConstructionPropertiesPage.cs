@@ -146,7 +146,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		    this.numWidth.BackColor = System.Drawing.Color.Transparent;
 		    resources.ApplyResources(this.numWidth, "numWidth");
 		    this.numWidth.Name = "numWidth";
-		    this.numWidth.ValueType = CyGUI.Controls.NumericValueType.Linear;
+		    this.numWidth.ValueType = CyGUI.Controls.NumericValueType.Length;
 		    this.numWidth.ValueChanged += new System.EventHandler(this.numWidth_ValueChanged);
 		    // 
 		    // numHeight
@@ -154,7 +154,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		    this.numHeight.BackColor = System.Drawing.Color.Transparent;
 		    resources.ApplyResources(this.numHeight, "numHeight");
 		    this.numHeight.Name = "numHeight";
-		    this.numHeight.ValueType = CyGUI.Controls.NumericValueType.Linear;
+		    this.numHeight.ValueType = CyGUI.Controls.NumericValueType.Length;
 		    this.numHeight.ValueChanged += new System.EventHandler(this.numWidth_ValueChanged);
 		    // 
 		    // grpLayoutSettings
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		    this.numSegemtLength.BackColor = System.Drawing.Color.Transparent;
 		    resources.ApplyResources(this.numSegemtLength, "numSegemtLength");
 		    this.numSegemtLength.Name = "numSegemtLength";
-		    this.numSegemtLength.ValueType = CyGUI.Controls.NumericValueType.Linear;
+		    this.numSegemtLength.ValueType = CyGUI.Controls.NumericValueType.Length;
 		    // 
 		    // label1
 		    // 
@@ -351,7 +351,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				if (properties.Materials.Count > 0)
 					aecMaterialSelectorFold.InitializeSelection(properties.Materials, 0);
 
-				catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.erbin];
+				catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Profiles];
 			}
 
 			base.OnInitDialogPage(sender, e);
@@ -446,7 +446,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			if (properties == null)
 				return;
 
-			IFileTypeCategory fileTypeCategory = IOManager.IOCategories[AECCategoryType.erbin];
+			IFileTypeCategory fileTypeCategory = IOManager.IOCategories[AECCategoryType.Profiles];
 			if (fileTypeCategory != null)
 			{
 				// Looked up by file extension; files with no profile loader are ignored.

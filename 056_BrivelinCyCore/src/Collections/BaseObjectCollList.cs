@@ -164,6 +164,19 @@ namespace Torvolio.CyCore.Collections
 			this.version++;
 		}
 
+		/// <summary>
+		/// Disposes every element that is disposable, then empties the list.
+		/// </summary>
+		public virtual void ClearAndDispose()
+		{
+			foreach (IBaseObject value in this.ToArray())
+			{
+				IDisposable disposable = value as IDisposable;
+				if (disposable != null) disposable.Dispose();
+			}
+			this.Clear();
+		}
+
 		public bool Contains(IBaseObject value) { return this.IndexOf(value) >= 0; }
 
 		public int IndexOf(IBaseObject value)

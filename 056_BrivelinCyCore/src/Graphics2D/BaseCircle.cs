@@ -13,7 +13,7 @@ namespace Torvolio.CyCore.Graphics2D
 	public class BaseCircle : BasePoly
 	{
 		public BaseCircle(Document doc, bool viewSpecific, Circle3 circle, Filled2DProperties properties)
-			: base(doc, viewSpecific, Discretize(circle), properties)
+			: base(doc, viewSpecific, Discretize(circle, properties), properties)
 		{
 		}
 
@@ -27,13 +27,40 @@ namespace Torvolio.CyCore.Graphics2D
 		{
 		}
 
-		private static Poly3 Discretize(Circle3 circle)
+		private static Poly3 Discretize(Circle3 circle, Filled2DProperties properties)
 		{
 			if (circle == null)
 			{
 				throw new BaseArgumentNullException("circle");
 			}
-			return circle.Discretize();
+			int segments = properties != null && properties.NumSegments >= 3 ? properties.NumSegments : Ellipse3.DefaultSegments;
+			return circle.Discretize(segments, true);
+		}
+
+		/// <summary>
+		/// The circle as it lies now (moved, turned or resized with the object): centre of its
+		/// outline points, radius to the first of them.
+		/// </summary>
+		public Circle3 Circle
+		{
+			get
+			{
+				Vector3 center = PolygonCenter(this.poly);
+				return new Circle3(center, center.GetDistanceTo(this.poly.Points[0]), this.poly.GetPolygonPlane().Normal);
+			}
+		}
+
+		/// <summary>
+		/// The mean of the polygon's points: the centre of a round outline discretized evenly.
+		/// </summary>
+		internal static Vector3 PolygonCenter(Poly3 outline)
+		{
+			Vector3 sum = new Vector3();
+			foreach (Vector3 point in outline.Points)
+			{
+				sum = sum + point;
+			}
+			return sum / outline.Points.Count;
 		}
 
 		public override object Clone()

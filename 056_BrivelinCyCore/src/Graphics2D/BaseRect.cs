@@ -37,6 +37,83 @@ namespace Torvolio.CyCore.Graphics2D
 		}
 
 		/// <summary>
+		/// The rectangle as it lies now (moved, turned or resized with the object): in the plane
+		/// of its outline, the bounds of the outline along the direction of its longest side (a
+		/// straight side also when the corners are rounded).
+		/// </summary>
+		public IGeo3D GeometricData
+		{
+			get
+			{
+				Matrix4 toLocal = this.poly.GetPolygonPlane().CreateInverseMatrix();
+				Poly3 local = new Poly3(this.poly);
+				local.Transform(toLocal);
+				int n = local.Points.Count;
+				double angle = 0.0;
+				double longest = -1.0;
+				for (int i = 0; i < n; i++)
+				{
+					Vector3 edge = local.Points[(i + 1) % n] - local.Points[i];
+					double length = Math.Sqrt(edge.x * edge.x + edge.y * edge.y);
+					if (length > longest)
+					{
+						longest = length;
+						angle = Math.Atan2(edge.y, edge.x);
+					}
+				}
+				double cos = Math.Cos(angle);
+				double sin = Math.Sin(angle);
+				double minU = double.MaxValue, minV = double.MaxValue, maxU = double.MinValue, maxV = double.MinValue;
+				foreach (Vector3 point in local.Points)
+				{
+					double u = point.x * cos + point.y * sin;
+					double v = -point.x * sin + point.y * cos;
+					minU = Math.Min(minU, u);
+					maxU = Math.Max(maxU, u);
+					minV = Math.Min(minV, v);
+					maxV = Math.Max(maxV, v);
+				}
+				Rect3 rect = new Rect3(0.0, 0.0, 0.0, maxU - minU, maxV - minV);
+				rect.leftBottom = FromSideFrame(minU, minV, cos, sin);
+				rect.rightBottom = FromSideFrame(maxU, minV, cos, sin);
+				rect.rightTop = FromSideFrame(maxU, maxV, cos, sin);
+				rect.leftTop = FromSideFrame(minU, maxV, cos, sin);
+				rect.Transform(Matrix4.Invert(toLocal));
+				return rect;
+			}
+		}
+
+		private static Vector3 FromSideFrame(double u, double v, double cos, double sin)
+		{
+			return new Vector3(u * cos - v * sin, u * sin + v * cos, 0.0);
+		}
+
+		/// <summary>
+		/// The outline of this rectangle with its rounded corners; null when it has no rounded
+		/// corners.
+		/// </summary>
+		public Poly3 CreateRoundedRect()
+		{
+			BaseRectRoundedProperties rounding = this.objectProps.GetTypedObject(typeof(BaseRectRoundedProperties)) as BaseRectRoundedProperties;
+			if (rounding == null || !rounding.RoundEdges)
+			{
+				return null;
+			}
+			return new Poly3(this.poly);
+		}
+
+		/// <summary>
+		/// The polygon of the corners (in order) with each corner rounded as the rounding
+		/// properties give (see RoundedCorners); the corners lie in a plane of the given normal.
+		/// </summary>
+		public static Poly3 CreateRoundedRect(Vector3 normal, BaseRectRoundedProperties rounding, Torvolio.CyMath.Collections.Vector3List corners, bool closed)
+		{
+			Poly3 outline = RoundedCorners(new Poly3(corners, closed), rounding);
+			outline.Closed = closed;
+			return outline;
+		}
+
+		/// <summary>
 		/// The corners of the closed polygon, each (in order, radius ArcSize[i]) replaced by an arc
 		/// of SegmentsCount segments tangent to both edges; a radius is at most half the shorter
 		/// edge. The polygon itself without rounding properties or with RoundEdges off.

@@ -37,6 +37,14 @@ namespace Torvolio.CyCore.Graphics2D
 			get { return this.triangleType; }
 		}
 
+		/// <summary>
+		/// The triangle as it lies now: base from the first to the second point, apex the third.
+		/// </summary>
+		public Triangle3 Triangle
+		{
+			get { return new Triangle3(this.poly); }
+		}
+
 		public override object Clone()
 		{
 			BaseTriangle obj = new BaseTriangle(this);

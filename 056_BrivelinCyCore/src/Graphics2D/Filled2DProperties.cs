@@ -20,6 +20,7 @@ namespace Torvolio.CyCore.Graphics2D
 		private double width;
 		private double height;
 		private double angle;
+		private int numSegments = Torvolio.CyMath.Geo3D.Ellipse3.DefaultSegments;
 
 		public Filled2DProperties(Type baseObjectType, int subType, Filled2DType filled2DType)
 			: this(baseObjectType, subType, filled2DType, new LineProperties(), new FillProperties())
@@ -47,6 +48,7 @@ namespace Torvolio.CyCore.Graphics2D
 			this.width = source.width;
 			this.height = source.height;
 			this.angle = source.angle;
+			this.numSegments = source.numSegments;
 		}
 
 		protected Filled2DProperties(SerializationInfo info, StreamingContext context)
@@ -58,6 +60,7 @@ namespace Torvolio.CyCore.Graphics2D
 			this.width = info.GetDouble("Width");
 			this.height = info.GetDouble("Height");
 			this.angle = info.GetDouble("Angle");
+			this.numSegments = info.GetInt32("NumSegments");
 		}
 
 		public Filled2DType Filled2DType
@@ -111,6 +114,16 @@ namespace Torvolio.CyCore.Graphics2D
 			set { this.angle = value; }
 		}
 
+		/// <summary>
+		/// The number of segments a full turn of a round shape (circle, ellipse, pie) is drawn
+		/// with.
+		/// </summary>
+		public int NumSegments
+		{
+			get { return this.numSegments; }
+			set { this.numSegments = value; }
+		}
+
 		public override void CopyValuesTo(CyDialogData destination)
 		{
 			if (destination == null)
@@ -128,6 +141,7 @@ namespace Torvolio.CyCore.Graphics2D
 				target.width = this.width;
 				target.height = this.height;
 				target.angle = this.angle;
+				target.numSegments = this.numSegments;
 			}
 		}
 
@@ -145,6 +159,7 @@ namespace Torvolio.CyCore.Graphics2D
 			info.AddValue("Width", this.width);
 			info.AddValue("Height", this.height);
 			info.AddValue("Angle", this.angle);
+			info.AddValue("NumSegments", this.numSegments);
 		}
 	}
 }

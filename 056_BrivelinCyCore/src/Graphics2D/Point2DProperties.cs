@@ -13,6 +13,8 @@ namespace Torvolio.CyCore.Graphics2D
 	public class Point2DProperties : BaseProperties
 	{
 		private MarkerProperties markerProps;
+		private PointDrawingType drawingType = PointDrawingType.CrossMark;
+		private double diameter = 0.1;
 
 		public Point2DProperties(Type baseObjectType, int subType)
 			: this(baseObjectType, subType, new MarkerProperties())
@@ -32,18 +34,40 @@ namespace Torvolio.CyCore.Graphics2D
 			: base(source)
 		{
 			this.markerProps = new MarkerProperties(source.markerProps);
+			this.drawingType = source.drawingType;
+			this.diameter = source.diameter;
 		}
 
 		protected Point2DProperties(SerializationInfo info, StreamingContext context)
 			: base(info, context)
 		{
 			this.markerProps = (MarkerProperties)info.GetValue("MarkerProps", typeof(MarkerProperties));
+			this.drawingType = (PointDrawingType)info.GetValue("DrawingType", typeof(PointDrawingType));
+			this.diameter = info.GetDouble("Diameter");
 		}
 
 		public MarkerProperties MarkerProps
 		{
 			get { return this.markerProps; }
 			set { this.markerProps = value ?? new MarkerProperties(); }
+		}
+
+		/// <summary>
+		/// Whether the point is marked with a cross or with a dot.
+		/// </summary>
+		public PointDrawingType DrawingType
+		{
+			get { return this.drawingType; }
+			set { this.drawingType = value; }
+		}
+
+		/// <summary>
+		/// The size of the mark (the cross's width or the dot's diameter).
+		/// </summary>
+		public double Diameter
+		{
+			get { return this.diameter; }
+			set { this.diameter = value; }
 		}
 
 		public override void CopyValuesTo(CyDialogData destination)
@@ -58,6 +82,8 @@ namespace Torvolio.CyCore.Graphics2D
 			if (target != null && target != this)
 			{
 				target.markerProps = new MarkerProperties(this.markerProps);
+				target.drawingType = this.drawingType;
+				target.diameter = this.diameter;
 			}
 		}
 
@@ -70,6 +96,8 @@ namespace Torvolio.CyCore.Graphics2D
 		{
 			base.GetObjectData(info, context);
 			info.AddValue("MarkerProps", this.markerProps);
+			info.AddValue("DrawingType", this.drawingType);
+			info.AddValue("Diameter", this.diameter);
 		}
 	}
 }

@@ -35,6 +35,19 @@ namespace Torvolio.CyCore.Settings
 			this.dataObjects.Add(this.unit);
 		}
 
+		/// <summary>
+		/// Applies the update settings that the vendor presets (the update category of the read-only preset
+		/// configuration) over the user's; without a preset configuration nothing changes.
+		/// </summary>
+		public void AppendUpdateSettings()
+		{
+			Torvolio.PrilaZo.Configuration.CyConfig preset = Torvolio.PrilaZo.GlobalConfig.PresetConfig;
+			if (preset != null)
+			{
+				Torvolio.PrilaZo.Update.UpdateManager.Options.ReadDefaults(preset.Categories["Update"]);
+			}
+		}
+
 		public CommonSettings Common
 		{
 			get { return this.common; }

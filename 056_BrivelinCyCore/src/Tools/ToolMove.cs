@@ -108,6 +108,11 @@ namespace Torvolio.CyCore.Tools
 			get { return this.translation; }
 		}
 
+		/// <summary>
+		/// When set, the move keeps the height: the translation has no z part.
+		/// </summary>
+		public bool DisableZ { get; set; }
+
 		public List<MultiSelectionModification> MultiSelection
 		{
 			get { return this.transformableObjects; }
@@ -149,6 +154,7 @@ namespace Torvolio.CyCore.Tools
 			}
 
 			this.translation.CopyValuesFrom(this.currentPoint - this.startPoint);
+			if (this.DisableZ) this.translation.z = 0;
 			MoveSelectedObjects(new Vector3());
 			return Result.Done;
 		}

@@ -5,19 +5,15 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Runtime.Serialization;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Graphic2D;
 using Torvolio.CyCore.Settings;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V3D;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Curves;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Commands;
 
 using Torvolio.PlugIns.PlanComposition.PlanChild;
 namespace Torvolio.PlugIns.PlanComposition.Plan

@@ -528,7 +528,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				base.OnMouseMove(sender, e);
 			}
 		}
-		public override void OnMouseUp(object sender, MouseEventArgs e, ContextMenuStrip contextMenu)
+		public override void OnMouseUp(object sender, MouseEventArgs e, ContextMenu contextMenu)
 		{
 			if (this.activePlanChild != null && this.activePlanChild.ViewMapChild != null)
 			{

@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Documentation.Annotations;
+using JetBrains.Annotations;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Torvolio.PlugIns.PlanComposition.Plan;
@@ -104,7 +104,7 @@ public abstract class BPlanChild : BaseObject
 
     public virtual ViewMapGeo ViewMapChild => viewMapChild;
 
-    internal abstract void UpdateCorners(Vector3 p1, Vector3 p2, bool update);
+    internal abstract void UpdateContent(Vector3 p1, Vector3 p2, bool update);
 
     [PublicAPI]
     public BPlanChild(Document doc, Vector3 p1, Vector3 p2, ViewMapPlan viewMapPlan)

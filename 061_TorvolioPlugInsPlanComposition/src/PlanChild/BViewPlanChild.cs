@@ -4,7 +4,6 @@ using System.Runtime.Serialization;
 using Torvolio.CaltaRa;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Enumerators;
 using Torvolio.CyCore.Measurement;
 using Torvolio.CyCore.Sections;
 using Torvolio.CyCore.Serialization;

@@ -6,7 +6,6 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyMath;
-using Torvolio.PlugIns.PlanComposition.Drawing;
 using Torvolio.PlugIns.PlanComposition.PlanChild;
 using Infragistics.Win.Misc;
 using Infragistics.Win.UltraWinEditors;

@@ -435,6 +435,14 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
         }
 
         /// <summary>
+        /// The frame shows its plan child (the owner), which is a document object already: it makes none.
+        /// </summary>
+        public override BaseObject CreateBaseObject(ViewMan2D viewMan2D)
+        {
+            return null;
+        }
+
+        /// <summary>
         /// Snaps to the nearest of the four frame corners within the distance; on a tie the earlier
         /// corner in list order wins.
         /// </summary>

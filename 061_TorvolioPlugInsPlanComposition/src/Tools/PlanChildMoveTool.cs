@@ -5,7 +5,6 @@ using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Geometry;
 using Torvolio.PlugIns.PlanComposition.PlanChild;
 
 namespace Torvolio.PlugIns.PlanComposition.Tools

@@ -6,7 +6,6 @@ using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Geometry;
 using Torvolio.PlugIns.PlanComposition.Plan;
 using Torvolio.PlugIns.PlanComposition.PlanChild;
 using System;

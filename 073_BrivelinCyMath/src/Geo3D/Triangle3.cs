@@ -84,9 +84,61 @@ namespace Torvolio.CyMath.Geo3D
       get { return 0.5 * (p2 - p1).CrossProduct(p3 - p1).Length; }
     }
 
+    /// <summary>
+    /// Length of the base p1 - p2.
+    /// </summary>
+    public double Width
+    {
+      get { return p1.GetDistanceTo(p2); }
+    }
+
+    /// <summary>
+    /// Distance of p3 from the line through the base p1 - p2.
+    /// </summary>
+    public double Height
+    {
+      get
+      {
+        double width = Width;
+        if (width == 0.0)
+          return p1.GetDistanceTo(p3);
+        return (p2 - p1).CrossProduct(p3 - p1).Length / width;
+      }
+    }
+
     #endregion // PROPERTIES
 
     #region METHODS
+
+    /// <summary>
+    /// Scales the triangle about the middle of its base to the given base length (the shape is
+    /// kept, so the height changes in proportion).
+    /// </summary>
+    public void SetWidth(double width)
+    {
+      double current = Width;
+      if (current > 0.0)
+        ScaleAtBaseMiddle(width / current);
+    }
+
+    /// <summary>
+    /// Scales the triangle about the middle of its base to the given height (the shape is kept,
+    /// so the base length changes in proportion).
+    /// </summary>
+    public void SetHeight(double height)
+    {
+      double current = Height;
+      if (current > 0.0)
+        ScaleAtBaseMiddle(height / current);
+    }
+
+    private void ScaleAtBaseMiddle(double factor)
+    {
+      Vector3 middle = p1.MidPoint(p2);
+      p1 = middle + (p1 - middle) * factor;
+      p2 = middle + (p2 - middle) * factor;
+      p3 = middle + (p3 - middle) * factor;
+    }
 
     public virtual object Clone()
     {

@@ -42,7 +42,7 @@ namespace PowerPlacement
 				Finish(true);
 				if (!doc.ToolStack.IsEmpty)
 				{
-					doc.ToolStack.Pop(Tool.Result.Cancel);
+					doc.ToolStack.Pop(Tool.Result.Abort);
 				}
 				return;
 			}
@@ -195,7 +195,7 @@ namespace PowerPlacement
 			finally
 			{
 				// Views are refreshed even when the method returns early or throws.
-				UpdateAllViews(ViewUpdateReason.BeforeAnything);
+				UpdateAllViews(ViewUpdateReason.InvalidateView);
 			}
 		}
 	}

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using FenviVan.MelvaTix.Elements.Beams;
+using FenviVan.MiviLio.NcStruct.CAM.HouseLapJoints;
 
 namespace FenviVan.MelvaTix.IxreTia
 {

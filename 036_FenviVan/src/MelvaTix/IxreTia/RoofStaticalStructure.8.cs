@@ -7,7 +7,7 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct.Lib3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyCore;
 using Torvolio.CySolid;
 using Torvolio.CyRoof;

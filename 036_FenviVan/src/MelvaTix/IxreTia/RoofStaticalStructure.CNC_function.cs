@@ -16,6 +16,7 @@ using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MiviLio.NcStruct.CAM.Drilling;
 using Torvolio.CyRoof;
 using FenviVan.MelvaTix.Elements.Roof;
+using FenviVan.MiviLio.NcStruct.CAM.Marking;
 
 namespace FenviVan.MelvaTix.IxreTia
 {

@@ -8,7 +8,7 @@ using System.Windows.Forms;
 using Infragistics.Win.Misc;
 
 
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;

@@ -12,9 +12,10 @@ using Torvolio.PrilaZo;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 
 using Torvolio.CyRoof;
+using Torvolio.CyMath;
 
 namespace FenviVan.MelvaTix.IxreTia
 {

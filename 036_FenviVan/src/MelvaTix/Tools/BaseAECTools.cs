@@ -488,23 +488,23 @@ namespace FenviVan.MelvaTix.Tools
           Triangle3 tr4 = new Triangle3();
           
           
-          tr1.v1 = new Vector3(-2, 0, -0.25);
-          tr1.v2 = new Vector3(2, 0, -0.25);
-          tr1.v3 = new Vector3(2, 0,  0.25);
+          tr1.p1 = new Vector3(-2, 0, -0.25);
+          tr1.p2 = new Vector3(2, 0, -0.25);
+          tr1.p3 = new Vector3(2, 0,  0.25);
 
-          tr2.v1 = new Vector3(2, 0, 0.25);
-          tr2.v2 = new Vector3(-2, 0, 0.25);
-          tr2.v3 = new Vector3(-2, 0, -0.25);
+          tr2.p1 = new Vector3(2, 0, 0.25);
+          tr2.p2 = new Vector3(-2, 0, 0.25);
+          tr2.p3 = new Vector3(-2, 0, -0.25);
 
           // tr3 and tr4 together cover the same rectangle as tr1 and tr2 with the other diagonal
           // and winding.
-          tr3.v1 = new Vector3(-2,0,-0.25);
-          tr3.v2 = new Vector3(2, 0, 0.25);
-          tr3.v3 = new Vector3(-2, 0, 0.25);
+          tr3.p1 = new Vector3(-2,0,-0.25);
+          tr3.p2 = new Vector3(2, 0, 0.25);
+          tr3.p3 = new Vector3(-2, 0, 0.25);
           
-          tr4.v1 = new Vector3(-2, 0, 0.25);
-          tr4.v2 = new Vector3(2, 0, -0.25);
-          tr4.v3 = new Vector3(-2, 0, -0.25);
+          tr4.p1 = new Vector3(-2, 0, 0.25);
+          tr4.p2 = new Vector3(2, 0, -0.25);
+          tr4.p3 = new Vector3(-2, 0, -0.25);
 
           tr1.Transform(m);
           tr2.Transform(m);
@@ -627,7 +627,7 @@ namespace FenviVan.MelvaTix.Tools
             return Tool.Result.GoOn;
         }
 
-        public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
+        public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
         {
             // Views are redrawn before the base handles the release.
             UpdateAllViews(ViewUpdateReason.InvalidateView);

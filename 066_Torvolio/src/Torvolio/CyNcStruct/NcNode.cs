@@ -79,6 +79,21 @@ namespace Torvolio.CyNcStruct
 			return GetClient(index);
 		}
 
+		/// <summary>
+		/// The client nodes of this node (not deeper) whose type is typ.
+		/// </summary>
+		public NcBaseObjCollection FindNodes(int typ)
+		{
+			NcBaseObjCollection nodes = new NcBaseObjCollection();
+			for (int i = 0; i < mClients.Count; i++)
+			{
+				NcNode node = GetClient(i);
+				if (node != null && node.Typ == typ)
+					nodes.Add(node);
+			}
+			return nodes;
+		}
+
 		public int ChildCount
 		{
 			get { return mClients.Count; }

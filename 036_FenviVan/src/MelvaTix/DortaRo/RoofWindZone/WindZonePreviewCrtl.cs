@@ -15,7 +15,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.CyMath.Geo3D;
-    using Torvolio.CyMath.Util;
+    using static Torvolio.CyMath.Util;
 
     /// <summary>
     /// WindZonePreviewCrtl

@@ -50,7 +50,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
 			base.OnPaint (sender, e);
 		}
 
-		public override void OnMouseUp(object sender, MouseEventArgs e, ContextMenuStrip contextMenu)
+		public override void OnMouseUp(object sender, MouseEventArgs e, ContextMenu contextMenu)
 		{
 			base.OnMouseUp (sender, e, contextMenu);
 		}

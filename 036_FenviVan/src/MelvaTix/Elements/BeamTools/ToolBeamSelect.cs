@@ -59,7 +59,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
             return base.OnKeyUp( sender, e, viewMap );
         }
 
-        public override Tool.Result OnMouseUp( object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu ) {
+        public override Tool.Result OnMouseUp( object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu ) {
             base.OnMouseUp( sender, e, viewMap, contextMenu );
             if( e.Button == MouseButtons.Right && contextMenu != null ) {
                 menu = contextMenu;

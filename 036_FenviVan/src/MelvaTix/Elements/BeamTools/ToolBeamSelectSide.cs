@@ -116,8 +116,8 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 		{
 			// Removes the item at index 2 twice, so the items at indices 2 and 3 go; the menu must
 			// have at least four items.
-			menu.Items.RemoveAt(2);
-			menu.Items.RemoveAt(2);
+			menu.MenuItems.RemoveAt(2);
+			menu.MenuItems.RemoveAt(2);
 		}	
 	}
 }

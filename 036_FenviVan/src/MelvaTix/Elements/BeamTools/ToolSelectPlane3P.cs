@@ -57,7 +57,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                 return base.OnKeyDown( sender, e, viewMap );
             }
         }
-        public override Tool.Result OnMouseUp( object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu ) {
+        public override Tool.Result OnMouseUp( object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu ) {
             base.OnMouseUp( sender, e, viewMap, contextMenu );
             // The menu is refilled on every right click with a context menu.
             if( e.Button == MouseButtons.Right && contextMenu != null ) {

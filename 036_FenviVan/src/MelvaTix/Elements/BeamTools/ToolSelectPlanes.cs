@@ -75,7 +75,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			return base.OnKeyUp(sender, e, viewMap);
 		}
 
-		public override Tool.Result OnMouseUp(object sender, System.Windows.Forms.MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
+		public override Tool.Result OnMouseUp(object sender, System.Windows.Forms.MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
 		{
 			base.OnMouseUp(sender, e, viewMap, contextMenu);
 

@@ -13,6 +13,7 @@ using Torvolio.PrilaZo.Attributes;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyVisu.Public;
 using Torvolio.Preview;
+using FenviVan.MelvaTix.Elements.Common;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {

@@ -16,7 +16,7 @@ using Torvolio.CySolid;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using FenviVan.MelvaTix.Elements.Common;
-using Torvolio.CyMath.Constants;
+using static Torvolio.CyMath.Constants;
 using FenviVan.MelvaTix.Elements.Beams;
 using System.Windows.Forms;
 

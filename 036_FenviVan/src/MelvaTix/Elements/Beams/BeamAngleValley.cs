@@ -1115,8 +1115,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
         this.edgeCoords.Transform(relTrans);
 
         Matrix34 R = relTrans.GetMatrix34();
-        this.plane1.Trans(R);
-        this.plane2.Trans(R);
+        this.plane1 = this.plane1 * R;
+        this.plane2 = this.plane2 * R;
       }
       catch (Exception ex)
       {

@@ -245,7 +245,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 Vector3 vector3 = invert.MultPoint(org) - vector2;
                 double angle2 = Torvolio.CyMath.Util.Atan2(vector3.y, vector3.x);
                 b = new PlanePN(this.arm.Origin, this.arm.MultNormalNotNormalize(new Vector3(0, 0, 1)));
-                PlanePN planePN2 = Torvolio.CyMath.PlanePN.Trans(b, invert);
+                PlanePN planePN2 = b * invert;
                 if (!this.BeamProperties.CutAlong)
                 {
                     // Without a saw cut along the board the reference height is raised by the

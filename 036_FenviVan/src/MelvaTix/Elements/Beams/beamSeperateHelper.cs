@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using Torvolio.CyRoof;
 using Torvolio.CyMath;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyMath.Constants;
+using static Torvolio.CyMath.Constants;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyNcStruct;

@@ -14,7 +14,7 @@
     using Torvolio.CyMath.Collections;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.CyMath.Geo3D;
-    using Torvolio.CyMath.Util;
+    using static Torvolio.CyMath.Util;
     using Torvolio.CyRoof;
     using Torvolio.CySolid;
     using Torvolio.PrilaZo;

@@ -5,7 +5,7 @@
     using Torvolio.CyMath;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.CyMath.Geo3D;
-    using Torvolio.CyMath.Util;
+    using static Torvolio.CyMath.Util;
     using Torvolio.CyRoof;
     using Torvolio.PrilaZo;
 

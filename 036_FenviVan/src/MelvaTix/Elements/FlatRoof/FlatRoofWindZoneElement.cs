@@ -23,6 +23,7 @@ using Torvolio.CyNcStruct.Lib3D;
 using System.Windows.Forms;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CySolid;
+using AxisType = Torvolio.CyMath.Util.AxisType;
 
 namespace FenviVan.MelvaTix.Elements.FlatRoof
 {
@@ -723,7 +724,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
               Poly2Ex clippedPoly = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, areaPolyResult, new Poly2Ex(rec));
               if (clippedPoly != null && clippedPoly.Contours.Count > 0)
               {
-                clippedPoly.RemoveUnnecessaryPoints();
+                clippedPoly.Contours.RemoveUnnecessaryPoints();
                 edgePolyInnerList.Add(clippedPoly);
               }
             }
@@ -733,7 +734,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
               Poly2Ex clippedPoly = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, areaPolyResult, new Poly2Ex(rec));
               if (clippedPoly != null && clippedPoly.Contours.Count > 0)
               {
-                clippedPoly.RemoveUnnecessaryPoints();
+                clippedPoly.Contours.RemoveUnnecessaryPoints();
                 edgePolyOutList.Add(clippedPoly);
               }
             }

@@ -7,7 +7,7 @@ using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyNcStruct;
 using Torvolio.CyNcStruct.Solids;

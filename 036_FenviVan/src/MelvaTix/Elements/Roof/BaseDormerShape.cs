@@ -13,7 +13,7 @@ using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Document;
+using static Torvolio.CyCore.Document;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.UndoRedo;
@@ -411,7 +411,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         private BaseLayoutProperties FindWallLayoutProps(Guid guid)
         {
-            var baseWall = FindChildren(typeof(BaseWall), false).GetByKey(guid) as BaseWall;
+            var baseWall = FindChildren(typeof(BaseWall), false)[guid] as BaseWall;
             if (baseWall != null)
             {
                 return baseWall.LayoutProps;
@@ -909,7 +909,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     var baseRoofWindow = (BaseRoofWindow)baseObject;
                     baseRoofWindow.OnParentChanged();
                     var creaseData = baseRoofWindow.ParentRoofCrease as IxreTia.Crease;
-                    if (creaseData != null && baseObjectCollList2.GetByKey(creaseData.BaseObjectReference) is BaseRoofCrease)
+                    if (creaseData != null && baseObjectCollList2[creaseData.BaseObjectReference] is BaseRoofCrease)
                     {
                         creaseData.PlaceRoofWindow(baseRoofWindow);
                     }
@@ -1063,7 +1063,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     {
                         // The copied wall is found by the same index the source wall has among the
                         // source walls, so both wall lists must keep the same order.
-                        var num = baseObjectCollList4.IndexOfKey(baseRoofSection2.SectionProperties.Data.WallInfo.WallGuid);
+                        var num = baseObjectCollList4.IndexOf(baseObjectCollList4[baseRoofSection2.SectionProperties.Data.WallInfo.WallGuid]);
                         if (num >= 0 && num < baseObjectCollList3.Count && baseObjectCollList3[num] is BaseWall baseWall)
                         {
                             baseRoofSection.SectionProperties.Data.WallInfo.WallGuid = baseWall.ObjectGuid;

@@ -18,7 +18,7 @@ using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Document;
+using static Torvolio.CyCore.Document;
 using Torvolio.CyCore.Hatchures;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyCore.V2D;
@@ -935,7 +935,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         public BaseRoofCrease FindRoofCrease(Guid creaseReference)
         {
             // The search includes dormer creases, so dormer creases can be found by GUID as well.
-            return FindChildren(typeof(BaseRoofCrease), true).GetByKey(creaseReference) as BaseRoofCrease;
+            return FindChildren(typeof(BaseRoofCrease), true)[creaseReference] as BaseRoofCrease;
         }
 
         /// <param name="sec"></param>
@@ -2979,7 +2979,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     Crease creaseData = window.ParentRoofCrease as Crease;
                     if (creaseData != null)
                     {
-                        BaseRoofCrease crease = creaseList.GetByKey(creaseData.BaseObjectReference) as BaseRoofCrease;
+                        BaseRoofCrease crease = creaseList[creaseData.BaseObjectReference] as BaseRoofCrease;
                         if (crease != null)
                         {
                             // The window is re-bound to this roof's current crease data, found by

@@ -33,6 +33,7 @@ using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.Elements.Roof.Cladding;
 using FenviVan.MelvaTix.Resources;
 using Application = Torvolio.CyCore.Application;
+using AxisType = Torvolio.CyMath.Util.AxisType;
 
 namespace FenviVan.MelvaTix.Elements.Roof
 {

@@ -19,6 +19,7 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
 using FenviVan.MelvaTix.IxreTia;
 using FenviVan.MelvaTix.Elements.Common;
+using AxisType = Torvolio.CyMath.Util.AxisType;
 
 namespace FenviVan.MelvaTix.Elements.Roof
 {

@@ -592,7 +592,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		public override bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
 		{
 			// Raises the insert event with a type check before the base writes the defaults.
-			AECEvents.FireOnInsertBaseObject(this, new AECEventArgs(eventArgs.CurrentPage, eAECEventArgsDescription.eCheckObjectType));
+			AECEvents.FireOnInsertBaseObject(this, new AECEventArgs(eventArgs.DialogPage, eAECEventArgsDescription.eCheckObjectType));
 
 			bool ret = base.WriteDefaults(eventArgs);
 

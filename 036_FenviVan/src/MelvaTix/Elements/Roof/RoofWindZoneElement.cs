@@ -6,7 +6,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Collections;
@@ -703,7 +703,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         if (collList == null)
           collList = shape.FindChildren(typeof(BaseRoofCrease));
 
-        var creaseBough = collList.GetByKey(creaseGuid) as BaseRoofCrease;
+        var creaseBough = collList[creaseGuid] as BaseRoofCrease;
         if (creaseBough == null)
           return null;
 
@@ -1167,7 +1167,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
           if (and != null && and.Contours.Count > 0)
           {
-            and.RemoveUnnecessaryPoints();
+            and.Contours.RemoveUnnecessaryPoints();
             roofPolys.Add(and);
           }
         }
@@ -1178,7 +1178,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
           if (andNot != null && andNot.Contours.Count > 0)
           {
-            andNot.RemoveUnnecessaryPoints();
+            andNot.Contours.RemoveUnnecessaryPoints();
 
             zonePolys.Add(andNot);
           }
@@ -1398,7 +1398,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
           if (and != null && and.Contours.Count > 0)
           {
-            and.RemoveUnnecessaryPoints();
+            and.Contours.RemoveUnnecessaryPoints();
             roofPolys.Add(and);
           }
         }
@@ -1409,7 +1409,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
           if (andNot != null && andNot.Contours.Count > 0)
           {
-            andNot.RemoveUnnecessaryPoints();
+            andNot.Contours.RemoveUnnecessaryPoints();
 
             zonePolys.Add(andNot);
           }

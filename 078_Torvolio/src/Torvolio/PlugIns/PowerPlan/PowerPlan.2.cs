@@ -69,5 +69,9 @@ namespace Torvolio.PlugIns.PowerPlan
         WashingMachine,
         FuseBox,
         SocketIroningStation,
+        /// <summary>
+        /// The ceiling outlet; a socket whose direction does not follow a wall.
+        /// </summary>
+        Socket,
     }
 }

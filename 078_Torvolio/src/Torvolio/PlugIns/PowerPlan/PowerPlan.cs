@@ -5,6 +5,7 @@ using System.Linq;
 using System.Windows.Forms;
 using System.Xml;
 using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
@@ -72,7 +73,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			toolGlobalSettings.ToolTipText = toolGlobalSettings.ToolName;
 			toolGlobalSettings.SubOrHowTools = new ToolsDataList();
 			toolGlobalSettings.ToolClickHandler += new ToolClickEventHandler(ToolGlobalSettings_Click);
-			plugInHost.CategoryAddTools(catTools, null, "");
+			plugInHost.CategoryAddTools(catTools, ApplicationRibbonTabs.None, "");
 			plugInHost.AddRibbonTabWithGroupsAndTools(ribbon);
 			string categoryName = Resources.strCategoryName;
 			// An existing category with the same name is reused, so the power symbols join it
@@ -81,10 +82,10 @@ namespace Torvolio.PlugIns.PowerPlan
 			plugInHost.RegisterBaseObjectType(powerCategory, typeof(PowerSymbol), Resources.strPowerSymbolPlural, true);
 			plugInHost.RegisterBasePropertiesObject(new PowerSymbolProperties(typeof(PowerSymbol), 0, 0.3, 0.3));
 			plugInHost.RegisterBasePropertiesObject(new RoomPowerEquipmentProperties(typeof(BRoom), 0));
-			PlugInMenuEntry menuEntry = new PlugInMenuEntry(this, Resources.strPlugInName, MenuCategories.Tools, SubMenuCategories.BuildingPlanning, new MenuEntryEventHandler(ToolPowerWizard_Menu), -1, null);
+			PlugInMenuEntry menuEntry = new PlugInMenuEntry(this, Resources.strPlugInName, MenuCategories.Tools, SubMenuCategories.ToolsPlugIns, new MenuEntryEventHandler(ToolPowerWizard_Menu), -1, null);
 			plugInHost.MenuAddEntry(menuEntry);
 			// Register the tool that should be used for power symbols
-			IFileTypeCategory fileCategory = IOManager.IOCategories[AECCategoryType.InteriorObjects];
+			IFileTypeCategory fileCategory = IOManager.IOCategories[AECCategoryType.PowerSymbols];
 			// The special placement tool is registered only if the interior objects category
 			// exists.
 			if (fileCategory != null)
@@ -227,7 +228,7 @@ namespace Torvolio.PlugIns.PowerPlan
 					equipmentTypes.Remove(userType);
 			}
 			// add all types from the user config 
-			string pathUserGoalMan = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.User, true), "PowerPlan.xml");
+			string pathUserGoalMan = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true), "PowerPlan.xml");
 			if (File.Exists(pathUserGoalMan))
 			{
 				CyConfig configGoalMan = new CyConfig(pathUserGoalMan);
@@ -259,7 +260,7 @@ namespace Torvolio.PlugIns.PowerPlan
 		internal static void SaveEquipmentTypes(List<RoomPowerEquipment> roomsEquipments, RoomPowerEquipment roomEquipment)
 		{
 			// all user data get saved in file 'PowerPlan.xml' in the user AppData folder
-			string path = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.User, true), "PowerPlan.xml");
+			string path = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true), "PowerPlan.xml");
 			new XmlDocument();
 			CyConfig config;
 			if (File.Exists(path))
@@ -268,7 +269,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			{
 				// A new user file starts with the "UserType" entry under "Types", so
 				// InitConfigData can find a type to attach the rooms to.
-				config = new CyConfig(Path.GetFileNameWithoutExtension(path), true, CyConfigStorageType.User);
+				config = new CyConfig(Path.GetFileNameWithoutExtension(path), true, CyConfigStorageType.LocalUserAppData);
 				config.Categories["Types", true].Options["UserType", true].Value = Resources.strUser;
 			}
 
@@ -311,7 +312,7 @@ namespace Torvolio.PlugIns.PowerPlan
 		{
 			// One undo entry covers every symbol changed in this call. It is closed after the
 			// loop.
-			source.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.UserData, Resources.strPowerSymbolSingular);
+			source.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Resources.strPowerSymbolSingular);
 			PowerSymbolProperties srcProps = source.PowerProps;
 			BRoom room = null;
 			// If several referenced objects are rooms, the last one found is used.
@@ -322,7 +323,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			}
 			// View updates are suppressed while many symbols change. They are enabled again at the
 			// end.
-			source.Document.DisableAllViewMans(ViewManEnableToggleFlags.SuppressViewManUpdate);
+			source.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
 			// Step through all power symbols (from the room) and change settings
 			List<PowerSymbol> powerSymbols = source.Document.FindBaseObjectsByType<PowerSymbol>(false);
@@ -402,7 +403,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			bool visibleRoom = false;
 			// Buildings, stories and rooms on excluded foils are skipped, along with everything
 			// below them.
-			ICollection<BBuilding> buildings = AECManager.GetEnvironment(viewMan.View.Document).Buildings;
+			BuildingList buildings = AECManager.GetEnvironment(viewMan.View.Document).Buildings;
 			foreach (BBuilding building in buildings)
 			{
 				if (viewMan.ViewVisibilities.ExcludedFoils.Contains(building.Foil))
@@ -462,8 +463,8 @@ namespace Torvolio.PlugIns.PowerPlan
 		{
 			// find out, which user wants to place
 			PowerItemInfo itI = PowerItemList.Find(p => p.Name == Resources.strDontTranslateFuseBox);
-			string path = IOManager.IORegistry[CyFileType.InteriorObjects].DefaultPaths.GetAbsolutePath(itI.File);
-			Tool tool = new PowerSymbolPlaceTool(new BMeshObject(view.Document, path), view.Document, view.ActiveFoil, "");
+			string path = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(itI.File);
+			Tool tool = new PowerSymbolPlaceTool(new BMeshObject(view.Document, path), view.Document, view.ActiveFoil, "", Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -510,7 +511,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			// 1. initialize Wizard parameters and property page
 			PowerPlanProperties data = new PowerPlanProperties(equipmentTypes);
 			// 2. initialize Wizard
-			view.Document.DisableAllViewMans(ViewManEnableToggleFlags.SuppressViewManUpdate);
+			view.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 			try
 			{
 				CyWizard wizard = new CyWizard();
@@ -579,7 +580,7 @@ namespace Torvolio.PlugIns.PowerPlan
 							// always remove all power symbols, in case we change the properties, we have to create them again
 							collDel.AddRange(tmpSymbols.ToArray());
 							if (collDel.Count > 0)   // we delete every power symbols and recreate them no, since they were added as BaseObjects
-								view.Document.Remove(collDel, CyCore.Document.UndoMode.NoUndo);
+								view.Document.Remove(collDel, CyCore.Document.UndoMode.None);
 
 							if (power.Create) // add new symbols
 							{
@@ -643,16 +644,16 @@ namespace Torvolio.PlugIns.PowerPlan
 									}
 								}
 								// insert Power Symbols into model
-								BFoilPowerSymbols foil = room.Story.Foils.BaseObjectList.FirstOrDefault(p => p is BFoilPowerSymbols) as BFoilPowerSymbols;
+								BFoilPowerSymbols foil = room.Story.Foils.BaseObjectList.OfType<BFoilPowerSymbols>().FirstOrDefault() as BFoilPowerSymbols;
 								if (foil == null)
 								{
 									CyCore.WorkingPlane wp = new CyCore.WorkingPlane(room.Foil.WorkingPlane);
-									foil = new BFoilPowerSymbols(view.Document, room.Story, ResourceHelper.GetString("strPowerFoil"), wp);
-									view.Document.Insert(foil, null, CyCore.Document.UndoMode.NoUndo);
+									foil = new BFoilPowerSymbols(view.Document, room.Story, CaltaRa.ResourceHelper.GetString("strPowerFoil"), wp);
+									view.Document.Insert(foil, null, CyCore.Document.UndoMode.None);
 									room.Story.AddFoil(foil);
 								}
 
-								view.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Insert, Resources.strInsertPowerSymbols);
+								view.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, Resources.strInsertPowerSymbols);
 
 								// The foil is made active before the visual objects are built, and
 								// those objects are created against this foil.
@@ -668,10 +669,10 @@ namespace Torvolio.PlugIns.PowerPlan
 										symbol.IsViewSpecific = false;
 									}
 								}
-								view.Document.Insert(collAdd, foil, CyCore.Document.UndoMode.NoUndo);
+								view.Document.Insert(collAdd, foil, CyCore.Document.UndoMode.None);
 							}
 							else if (collDel.Count > 0) // remove symbols
-								view.Document.Remove(collDel, CyCore.Document.UndoMode.NoUndo);
+								view.Document.Remove(collDel, CyCore.Document.UndoMode.None);
 						}
 					}
 				}

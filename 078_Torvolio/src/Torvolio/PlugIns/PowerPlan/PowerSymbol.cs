@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.PowerPlan
         #endregion
 
         #region Constructors 
-        public PowerSymbol(Document doc, V2DObjectCollList v2DObjectList, string symbolFile, PowerSymbolType powerSymbolType, BRoom parentRoom, PowerSymbolProperties powerSymbolProperties, string object3D, bool scaleToProps) 
+        public PowerSymbol(Document doc, V2DObjectList v2DObjectList, string symbolFile, PowerSymbolType powerSymbolType, BRoom parentRoom, PowerSymbolProperties powerSymbolProperties, string object3D, bool scaleToProps = false) 
             : base(doc, v2DObjectList, symbolFile, powerSymbolProperties)
         {
             type = powerSymbolType;
@@ -56,7 +56,7 @@ namespace Torvolio.PlugIns.PowerPlan
             }
 
             PowerSymbolProperties props = PowerProps;
-            V2DBoundingBox bounds = v2dObjects.GetBoundingBox();
+            V2DBoundingBox bounds = v2DObjects.GetBoundingBox();
             // Height-to-width ratio of the loaded 2D geometry, kept for Reshape. For example,
             // bounds of 20 × 10 give 0.5. A zero width gives an infinite or NaN ratio rather than
             // an exception.
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 type == PowerSymbolType.Socket3 ||
                 type == PowerSymbolType.Socket4)
             {
-                foreach (V2DObject v2d in v2dObjects)
+                foreach (V2DObject v2d in v2DObjects)
                 {
                     V2DLine line = v2d as V2DLine;
                     if (line != null)
@@ -278,7 +278,7 @@ namespace Torvolio.PlugIns.PowerPlan
                     otherSymbol.wallInfo.Seg.CopyValuesFrom(wallInfo.Seg);
                     // The new symbol's distance from the wall is this symbol's distance plus this
                     // symbol's 2D height, so it is stacked directly beyond it.
-                    otherSymbol.wallInfo.Distance = wallInfo.Distance + v2dObjects.GetBoundingBox().Height;
+                    otherSymbol.wallInfo.Distance = wallInfo.Distance + v2DObjects.GetBoundingBox().Height;
                     if (!otherSymbol.wallInfo.OtherSymbols.Contains(ObjectGuid))
                         otherSymbol.wallInfo.OtherSymbols.Add(ObjectGuid);
 
@@ -351,7 +351,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 // The distance from the wall is half of this symbol's height plus the full heights
                 // of all members with a lower index. For example, an own height of 10 with lower
                 // members of 8 and 12 gives 5 + 20 = 25.
-                wallInfo.Distance = v2dObjects.GetBoundingBox().Height/2;
+                wallInfo.Distance = v2DObjects.GetBoundingBox().Height/2;
                 foreach (Guid thisGuid in wallInfo.OtherSymbols)
                 {
                     PowerSymbol f = Document.FindBaseObjectByGuid(thisGuid) as PowerSymbol;
@@ -579,7 +579,7 @@ namespace Torvolio.PlugIns.PowerPlan
             {
                 // The line colour is reapplied after loading so that all lines take the colour
                 // from the properties.
-                foreach (V2DObject o in v2dObjects)
+                foreach (V2DObject o in v2DObjects)
                 {
                     if (o.LineProps != null)
                         o.LineProps.LineColor = powerProps.LineColor;
@@ -644,7 +644,7 @@ namespace Torvolio.PlugIns.PowerPlan
         /// <param name="viewMan"></param>
         public override void Insert2DRep(ViewMan2D viewMan)
         {
-            foreach (V2DObject o in v2dObjects)
+            foreach (V2DObject o in v2DObjects)
             {
                 if (o.LineProps != null)
                     o.LineProps.LineColor = PowerProps.LineColor;
@@ -702,7 +702,7 @@ namespace Torvolio.PlugIns.PowerPlan
         {
             get
             {
-                BBox2 bounds = v2dObjects.GetBoundingBox();
+                BBox2 bounds = v2DObjects.GetBoundingBox();
                 Rect3 rect = new Rect3(new Vector3(bounds.min), bounds.Width, bounds.Height);
                 // The rectangle is built in local symbol coordinates, then placed with the full
                 // transform.
@@ -718,7 +718,7 @@ namespace Torvolio.PlugIns.PowerPlan
         {
             get
             {
-                Poly2 collisionPoly = v2dObjects.GetBoundingBox().CreatePolygon();
+                Poly2 collisionPoly = v2DObjects.GetBoundingBox().CreatePolygon();
                 collisionPoly.Transform(Transformation.Matrix);
                 return (Poly2)collisionPoly;
             }
@@ -798,7 +798,7 @@ namespace Torvolio.PlugIns.PowerPlan
                     }
                 }
 
-                if (props.TransferSettings != PowerItemTransferSettings.NoTransfer)
+                if (props.TransferSettings != PowerRepTransferSettings.Object)
                 {
                     PowerPlan.CopyPowerSymbolProps(this);
                 }
@@ -824,16 +824,16 @@ namespace Torvolio.PlugIns.PowerPlan
                 SymbolLoader loader = new SymbolLoader();
                 // The symbol file is resolved against the default v2d paths. A null result leaves
                 // the current geometry untouched.
-                V2DObjectList list = loader.Load(IOManager.IORegistry[CyFileType.V2DObject].DefaultPaths.GetAbsolutePath(props.SymbolFile));
+                V2DObjectList list = loader.Load(IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(props.SymbolFile));
             
                 if (list != null)
                 {
                     // The list is refilled in place, so holders of the collection see the new
                     // geometry.
-                    v2dObjects.Clear();
-                    v2dObjects.AddRange(list);
+                    v2DObjects.Clear();
+                    v2DObjects.AddRange(list);
                     
-                    foreach (V2DObject o in v2dObjects)
+                    foreach (V2DObject o in v2DObjects)
                     {
                         if (o.LineProps != null)
                             o.LineProps.LineColor = props.LineColor;
@@ -868,17 +868,17 @@ namespace Torvolio.PlugIns.PowerPlan
                 V2DBoundingBox bounds = V2DObjects.GetBoundingBox();
                 
                 // load item and center bounding box around root node:
-                node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.ModelData].DefaultPaths.GetAbsolutePath(powerProps.Object3D));
+                node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(powerProps.Object3D));
 
                 // If the stored path fails, it is retried in relative form. On success the
                 // relative path is saved, so later loads succeed directly.
                 if (node == null)
                 {
-                    string triedRelative = IOManager.IORegistry[CyFileType.ModelData].DefaultPaths
+                    string triedRelative = IOManager.IORegistry[CyFileType.Object].DefaultPaths
                         .TryGetRelativePath(powerProps.Object3D);
                     if (triedRelative != null)
                     {
-                        node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.ModelData].DefaultPaths
+                        node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].DefaultPaths
                             .GetAbsolutePath(triedRelative));
                         if (node != null)
                         {
@@ -1150,7 +1150,7 @@ namespace Torvolio.PlugIns.PowerPlan
         public void Reshape(double newWidth, double newHeight, bool undo)
         {
             PowerSymbolProperties props = PowerProps;
-            BBox2 bounds = v2dObjects.GetBoundingBox();
+            BBox2 bounds = v2DObjects.GetBoundingBox();
             // The ratio is taken again from the current geometry, so the aspect ratio follows the
             // present shape.
             ratio = bounds.Height/bounds.Width;

@@ -95,11 +95,11 @@ namespace Torvolio.PlugIns.PowerPlan
                 // Work on a copy of the parent symbol so the preview never alters the placed
                 // symbol.
                 this.symbolParent = new PowerSymbol(symbolProperties.Parent as PowerSymbol);
-                catalogSymbol.Category = CatalogCategoryType.SymbolFile2D;
-                catalogSymbol.File = IOManager.IORegistry[CyFileType.SymbolFile2D].DefaultPaths.GetAbsolutePath(symbolProperties.SymbolFile);
+                catalogSymbol.Category = CatalogCategoryType.Graphics2D;
+                catalogSymbol.File = IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(symbolProperties.SymbolFile);
 
-                catalogObject.Category = CatalogCategoryType.SymbolFile3D;
-                catalogObject.File = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D);
+                catalogObject.Category = CatalogCategoryType.Objects;
+                catalogObject.File = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D);
 
 
                 if (symbolParent != null)
@@ -133,9 +133,9 @@ namespace Torvolio.PlugIns.PowerPlan
             // This blocks re-entry while editors are being filled, because their change events
             // call back into this method.
             if (updatingDialogData)
-                return CyGUI.Base.UpdateDialogDataResult.NoChangeForm;
+                return CyGUI.Base.UpdateDialogDataResult.NoOperation;
             if (symbolProperties == null)
-                return CyGUI.Base.UpdateDialogDataResult.Nothing;
+                return CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 }
 
                 numPosZ.Value = symbolProperties.FixedPosition.z;
-                result = CyGUI.Base.UpdateDialogDataResult.UpdateOnlyThisForm;
+                result = CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -197,9 +197,9 @@ namespace Torvolio.PlugIns.PowerPlan
                 }
                 // The Z position is stored whether or not a 3D object is enabled.
                 symbolProperties.FixedPosition.z = numPosZ.Value;
-                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetRelativePath(catalogObject.File);
+                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(catalogObject.File);
 
-                result = CyGUI.Base.UpdateDialogDataResult.UpdateBothForms;
+                result = CyGUI.Base.UpdateDialogDataResult.DataValidated;
             }
             // This runs after both loading and applying. When the aspect ratio is kept, one side
             // is recomputed from the symbol's aspect ratio and written back to the editors.
@@ -364,7 +364,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numSymbolHeight.MaxValue = 10000D;
             numSymbolHeight.Name = "numSymbolHeight";
             numSymbolHeight.Value = 0.3D;
-            numSymbolHeight.ValueType = NumericValueType.Height;
+            numSymbolHeight.ValueType = NumericValueType.Length;
             numSymbolHeight.ValueChanged += OnChangeProps;
             // 
             // numSymbolWidth
@@ -375,7 +375,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numSymbolWidth.MaxValue = 10000D;
             numSymbolWidth.Name = "numSymbolWidth";
             numSymbolWidth.Value = 0.3D;
-            numSymbolWidth.ValueType = NumericValueType.Height;
+            numSymbolWidth.ValueType = NumericValueType.Length;
             numSymbolWidth.ValueChanged += OnChangeProps;
             // 
             // lblSymbolLength
@@ -407,7 +407,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numPosZ.MaxValue = 10000D;
             numPosZ.Name = "numPosZ";
             numPosZ.Value = 0.3D;
-            numPosZ.ValueType = NumericValueType.Height;
+            numPosZ.ValueType = NumericValueType.Length;
             // 
             // lblPosZ
             // 
@@ -429,7 +429,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numHeight3D.MinValue = 0.0001D;
             numHeight3D.Name = "numHeight3D";
             numHeight3D.Value = 0.3D;
-            numHeight3D.ValueType = NumericValueType.Height;
+            numHeight3D.ValueType = NumericValueType.Length;
             numHeight3D.ValueChanging += OnChangeProps;
             numHeight3D.ValueChanged += OnChangeProps;
             // 
@@ -464,7 +464,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numWidth3D.MinValue = 0.0001D;
             numWidth3D.Name = "numWidth3D";
             numWidth3D.Value = 0.3D;
-            numWidth3D.ValueType = NumericValueType.Height;
+            numWidth3D.ValueType = NumericValueType.Length;
             numWidth3D.ValueChanging += OnChangeProps;
             numWidth3D.ValueChanged += OnChangeProps;
             // 
@@ -487,7 +487,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numDepth3D.MinValue = 0.0001D;
             numDepth3D.Name = "numDepth3D";
             numDepth3D.Value = 0.3D;
-            numDepth3D.ValueType = NumericValueType.Height;
+            numDepth3D.ValueType = NumericValueType.Length;
             numDepth3D.ValueChanging += OnChangeProps;
             numDepth3D.ValueChanged += OnChangeProps;
             // 
@@ -634,14 +634,14 @@ namespace Torvolio.PlugIns.PowerPlan
                     numDepth3D.Value = CyMath.Util.Round(symbolProperties.Object3DSize.y, 4);
                     numHeight3D.Value = CyMath.Util.Round(symbolProperties.Object3DSize.z, 4);
                 }
-                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetRelativePath(e.FileName);
+                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(e.FileName);
             }
             OnDialogPageChanged(this, null);
         }
 
         private void OnCatFileChanged(object sender, FileChangedEventArgs e)
         {
-            symbolProperties.SymbolFile = IOManager.IORegistry[CyFileType.SymbolFile2D].DefaultPaths.GetRelativePath(e.FileName);
+            symbolProperties.SymbolFile = IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetRelativePath(e.FileName);
             UpdatePreview(true);
             OnDialogPageChanged(this, null);
         }
@@ -706,7 +706,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // Re-enabling 3D reloads the stored 3D file, which resets the size to that file's
             // extents and discards earlier manual sizes.
             if (chk3DObjects.Checked)
-                OnCatFileObject3DChaned(sender, new FileChangedEventArgs(IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D)));
+                OnCatFileObject3DChaned(sender, new FileChangedEventArgs(IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D)));
             else
                 UpdateDialogData(true);
         }

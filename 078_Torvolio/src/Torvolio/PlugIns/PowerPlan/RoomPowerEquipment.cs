@@ -6,6 +6,7 @@ using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
@@ -1015,7 +1016,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // Path.Combine with a single element simply returns the resolved absolute symbol path.
             string text = Path.Combine(new string[1]
             {
-               IOManager.IORegistry[CyFileType.SymbolFile].DefaultPaths.GetAbsolutePath(powerItemInfo.File)
+               IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(powerItemInfo.File)
             });
             // If the symbol file is missing, nothing is added and no error is raised.
             if (!File.Exists(text))
@@ -1038,7 +1039,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // powerSymbolProps reaches the PowerSymbolProperties copy constructor.
             powerSymbolProperties.SetDefaultPosZ(result, this);
             powerSymbolProperties.SetPlaceSettings(result);
-            string absolutePath = IOManager.IORegistry[CyFileType.SceneNode3DFile].DefaultPaths.GetAbsolutePath(powerSymbolProperties.Object3D);
+            string absolutePath = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(powerSymbolProperties.Object3D);
             // Failing to load the 3D node only leaves Object3DSize unset. It must not stop the
             // symbol from being created.
             try
@@ -1052,10 +1053,10 @@ namespace Torvolio.PlugIns.PowerPlan
             {
             }
 
-            PowerSymbol powerSymbol = new PowerSymbol(doc, null, text, result, room, powerSymbolProperties, powerItemInfo.Object3D, Placed: true);
+            PowerSymbol powerSymbol = new PowerSymbol(doc, new SymbolLoader().Load(text), text, result, room, powerSymbolProperties, powerItemInfo.Object3D, scaleToProps: true);
             // Line colour is applied once to the template, before cloning, so every copy inherits
             // LineColor.
-            foreach (V2DObject v2DObject in (V2DObjectCollList)powerSymbol.V2DObjects)
+            foreach (V2DObject v2DObject in powerSymbol.V2DObjects)
             {
                if (v2DObject.LineProps != null)
                {

@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 								try
 								{
 									Matrix4 matrix4 = viewMan2D.Transform.Inverse();
-									v2DMeshObject = new V2DMeshObject(bMeshObject.GetVisualizationObject(), tool.CurrentPoint, matrix4, CyGUI.Drawing.LineProperties.Default, V2DObjectBehaviorFlags.LocalVisible | V2DObjectBehaviorFlags.GlobalVisible | V2DObjectBehaviorFlags.SnapPoints, viewMan2D.RepresentationFlags);
+									v2DMeshObject = new V2DMeshObject(bMeshObject.GetVisualizationObject(), tool.CurrentPoint, matrix4, CyGUI.Drawing.LineProperties.Default, V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Snapable, viewMan2D.RepresentationFlags);
 									line2List = v2DMeshObject.GetLines();
 								}
 								catch
@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 			}
 			try
 			{
-				Tool.Document.UpdateAllViews(ViewUpdateReason.BeforeAnything, null);
+				Tool.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, null);
 				if (visuObject != null)
 				{
 					visuObject.TransformControl.RotateZ(deltaAngle);
@@ -356,7 +356,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 					}
 				}
 				list.Clear();
-				Tool.Document.UpdateAllViews(ViewUpdateReason.OnlyCursors, null);
+				Tool.Document.UpdateAllViews(ViewUpdateReason.DrawCursor, null);
 			}
 			catch (Exception e)
 			{

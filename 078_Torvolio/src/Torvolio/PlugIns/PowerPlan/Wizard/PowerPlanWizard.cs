@@ -739,7 +739,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             }
             foreach (IBaseObject item in roomPreview.Document.SelectedObjects)
             {
-                vm.UpdateView(ViewUpdateReason.ViewMapClipChanged, vm);
+                vm.UpdateView(ViewUpdateReason.ChangeInView, vm);
             }
         }
         private void roomPreview_KeyDown(object sender, KeyEventArgs e)
@@ -766,7 +766,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
         private void roomPreview_MouseWheel(object sender, MouseEventArgs e)
         {
             vm.OnMouseWheel(sender, e);
-            vm.UpdateView(ViewUpdateReason.ClipChanged, vm);
+            vm.UpdateView(ViewUpdateReason.ChangeInView, vm);
         }
         /// <summary>
         /// Builds the preview data for one room: the light floor, a darker outline of the inner
@@ -863,7 +863,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             updatePowerEquipment();
             roomPreview.ClearView();
             roomPreview.DisableUpdate();
-            roomPreview.Document.DisableAllViewMans(ViewManEnableToggleFlags.SuppressUpdateOnClipChanged);
+            roomPreview.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
             var symbolObjects                       = new V2DObjectList();
             // Returns with view managers and preview updates still disabled when no room info
             // exists.
@@ -1162,9 +1162,9 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             if (data == null)
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
             updatingDialogData         = true;
             UpdateDialogDataResult any;
             if (updateDialogData)
@@ -1237,7 +1237,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                     data.Rooms.Add(roomInfo);
                 curType.PowerSymbolProps.KeepAspectRatio    = !chkDistortedSize.Checked;
                 curType.LineColor                           = clrLineColor.Color;
-                any                                         = UpdateDialogDataResult.Successful;
+                any                                         = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -1683,7 +1683,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                     this.numSymbolWidth.Value = this.numSymbolWidth.Value * num;
                 }
             }
-            this.roomPreview.Document.DisableAllViewMans(ViewManEnableToggleFlags.SuppressUpdateOnClipChanged);
+            this.roomPreview.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
             foreach (PowerSymbol powerSymbol in roomInfo.Symbols)
             {
                 powerSymbol.PowerProps.KeepAspectRatio = !chkDistortedSize.Checked;
