@@ -366,7 +366,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		{
 			SetSymbolColor(line2DProperties);
 		}
-		view2DControl.Add(line2DProperties.Symbol, addToRegenList: true, updateView: false);
+		view2DControl.Add(line2DProperties.Symbol, true, false);
 		updatingDialogData = false;
 	}
 
@@ -381,7 +381,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 			item.LineProps.LineColor = props.LineProps.LineColor;
 		}
 		view2DControl.ClearView();
-		view2DControl.Add(props.Symbol, addToRegenList: true, updateView: false);
+		view2DControl.Add(props.Symbol, true, false);
 	}
 
 	/// <summary>

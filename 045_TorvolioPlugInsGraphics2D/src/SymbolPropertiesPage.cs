@@ -226,7 +226,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				else
 					return;
 			}
-			V2DObjectCollList v2dObjects = symbol.V2DObjects.Copy();	// no new vo instances so don't use symbol.V2DObjects
+			V2DObjectList v2dObjects = new V2DObjectList(symbol.V2DObjects);	// no new vo instances so don't use symbol.V2DObjects
 			foreach (V2DObject v2DObject in v2dObjects)
 			{
 				if (v2DObject.FillProps != null && symbolProps.FillProps != null)

@@ -2,6 +2,7 @@ using System;
 using System.Text;
 using System.Resources;
 using System.Drawing;
+using System.Windows.Forms;
 
 namespace Torvolio.Plugins.Terrain
 {
@@ -45,6 +46,23 @@ namespace Torvolio.Plugins.Terrain
 		public static string GetString(string name)
 		{
 			return resManagerStrings.GetString (name);
+		}
+
+		/// <summary>
+		/// Sets the text of the control and of its child controls from the string resources
+		/// ("<control name>.Text"); a control without an entry keeps its text.
+		/// </summary>
+		public static void ApplyResources(Control control)
+		{
+			string text = resManagerStrings.GetString (control.Name + ".Text");
+			if (text != null)
+			{
+				control.Text = text;
+			}
+			foreach (Control child in control.Controls)
+			{
+				ApplyResources (child);
+			}
 		}
 
 		public static Guid GetGuid(string guidName)

@@ -124,7 +124,7 @@ namespace Torvolio.PlugIns.Terrain {
             }
 
             // These steps run in both directions. The complex-profile group is enabled only for
-            // ProfileType.Complex, and the settings panel only while Create is checked.
+            // ProfileType.Profile2, and the settings panel only while Create is checked.
             r.Profile = ah.Face;
             j.Enabled = v.SelectedIndex == (int)ProfileType.Profile2;
             ag.Enabled = af.Checked;

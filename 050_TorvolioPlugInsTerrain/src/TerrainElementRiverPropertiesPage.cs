@@ -37,7 +37,7 @@ namespace Torvolio.Plugins.Terrain
         {
             InitializeComponent();
 
-            LocalizeDialog();
+            ResourceHelper.ApplyResources(this);
         }
 
         #region Designer Code

@@ -66,9 +66,9 @@ namespace Torvolio.Plugins.Terrain
                 prvFillProperties.FillProperties = aecProps.FillProps;
 
                 // The material selector is initialised only when there is at least one material,
-                // and with the LINE material type.
+                // and with the first material.
                 if (aecProps.Materials.Count > 0)
-                    aecMaterialSelector.InitializeSelection(aecProps.Materials, Torvolio.CaltaRa.Elements.AECMaterial.MaterialType.LINE);
+                    aecMaterialSelector.InitializeSelection(aecProps.Materials, 0);
                 textureTransformSelector.TextureTransform = aecProps.TextureTransform;
 
                 var terrace = aecProps.Parent as Torvolio.CaltaRa.Elements.Terrain.TerrainElementTerrace;
@@ -131,6 +131,15 @@ namespace Torvolio.Plugins.Terrain
         /// Both preview handlers pass non-visual changes to the page, so the dialog learns about
         /// line or fill edits.
         /// </summary>
+        /// <summary>
+        /// Line and fill edits are reported through the non-visual change path.
+        /// </summary>
+        private void EventHookup()
+        {
+            prvLineProperties.PropertiesChanged += pvLineProperties_NonVisualParamChanged;
+            prvFillProperties.PropertiesChanged += pvLinesFillProperties_NonVisualParamChanged;
+        }
+
         void pvLinesFillProperties_NonVisualParamChanged(object sender, Torvolio.CyGUI.Drawing.PropertiesPreviewEventArgs e)
         {
             OnNonVisualParamChanged(sender, e);

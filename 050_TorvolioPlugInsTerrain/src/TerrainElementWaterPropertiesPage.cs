@@ -41,7 +41,7 @@ namespace Torvolio.Plugins.Terrain
         public TerrainElementWaterPropertiesPage()
         {
             InitializeComponent();
-            Localize();
+            ResourceHelper.ApplyResources(this);
         }
 
         protected override void Dispose(bool disposing)

@@ -3058,11 +3058,16 @@ namespace Torvolio.CyCore
 			}
 			return returnValue;
 		}
+		/// <summary>
+		/// While set, selected objects show no hooks (a preview that moves its objects itself).
+		/// </summary>
+		public bool DisableHooks { get; set; }
+
 		public virtual void ShowHooks(BaseObject hookObject)
 		{
 			try
 			{
-				if((hookObject == null) || !(hookObject is IReshapeable))
+				if(this.DisableHooks || (hookObject == null) || !(hookObject is IReshapeable))
 					return;
 
 				IReshapeable reshapeable = hookObject as IReshapeable;

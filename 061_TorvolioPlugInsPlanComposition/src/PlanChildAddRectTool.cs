@@ -40,7 +40,7 @@ internal class PlanChildRectangleTool : ToolRectangle
   /// </summary>
   internal PlanChildRectangleTool(Document doc, BFoil foil, string undoText, bool insertPlanChild,
     IViewMap viewMap) :
-    base(doc, foil, undoText, null, ExclusiveMode.Off, 2, RectType.Corners)
+    base(doc, foil, undoText, null, ExclusiveMode.Nestable, 2, RectType.Corners)
   {
     // The start map must be a plan map.
     if(!(this.StartViewMap is ViewMapPlan))
@@ -97,7 +97,7 @@ internal class PlanChildRectangleTool : ToolRectangle
         this.document.InsertExclusively(planChild, this.StartViewMap, this.undoText);
       }
 
-      return Result.Completed;
+      return Result.Done;
     }
 
     // Before the last point, the base result is passed through unchanged.
@@ -121,7 +121,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
   /// The standard constructor.
   /// </summary>
   public PlanChildResizeTool(Document doc, BFoil foil, string undoText, BPlanChild planChild, Vector3 fixedPoint) :
-    base(doc, foil, "", null, ExclusiveMode.Off, 2, RectType.Corners)
+    base(doc, foil, "", null, ExclusiveMode.Nestable, 2, RectType.Corners)
   {
     if (planChild == null)
     {
@@ -176,7 +176,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
 
     // create undo entry - as we're modifying the object, we MUST take care of the undo system,
     // at least if this shouldn't happen during the drawing of a polygon.
-    this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.UndoObj, ResourceHelper.GetString("strUndoPlanChildSize"));
+    this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, ResourceHelper.GetString("strUndoPlanChildSize"));
 
     // Get the view
     ViewMan view = planChild.ViewMap.ViewMan;
@@ -204,7 +204,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
     this.document.DocUndoManager.CloseEntry();
 
     // Every point completes the tool, since the first corner came from the constructor.
-    return Result.Completed;
+    return Result.Done;
   }
 
   /// <inheritdoc cref="ISnapableTool.SnapSource"/>

@@ -210,8 +210,8 @@ namespace Torvolio.PlugIns.PlanComposition
 			{
                 // The help menu entry, and the registration of the internal object types below,
                 // happen only when a help file path is returned; with a null path neither is done.
-                PlugInMenuEntry ttMenu = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"),MenuCategories.Applications,
-					SubMenuCategories.CustomPlugInApp,new MenuEntryEventHandler(this.OnHelp),-1,null);
+                PlugInMenuEntry ttMenu = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"),MenuCategories.PlugIns,
+					SubMenuCategories.ToolsPlugIns,new MenuEntryEventHandler(this.OnHelp),-1,null);
 
                 plugInHost.MenuAddEntry((object)ttMenu);
                 //============
@@ -513,7 +513,7 @@ namespace Torvolio.PlugIns.PlanComposition
 			BPlanChild2D child = new BPlanChild2D(document, childViewMan, tvm, p1,p2, viewPortMin, viewPortMax, activeFoil);
 
 			// add child to document
-			document.InsertExclusively(child,tvm,Document.UndoMode.DontRecord);
+			document.InsertExclusively(child,tvm,Document.UndoMode.None);
 
 			return child;
 		}
@@ -617,7 +617,7 @@ namespace Torvolio.PlugIns.PlanComposition
 
                         // delete plan child
                         activeView.Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modify,ResourceHelper.GetString("strUndoPlanChildDelete"));
-                        activeView.Document.Remove(planChild, Document.UndoMode.Record);
+                        activeView.Document.Remove(planChild, Document.UndoMode.CreateItem);
                         activeView.Document.DocUndoManager.CloseEntry();
                     }
                 }

@@ -54,8 +54,7 @@ namespace Torvolio.PlugIns.PlanComposition
     /// The standard constructor.
     /// </summary>
     public SelectViewDialog()
-      : base(DialogCreateFlags.CenterParentWindow
-      | DialogCreateFlags.AllowModalDialog)
+      : base(DialogCreateFlags.None)
     {
       this.InitializeComponent();
     }

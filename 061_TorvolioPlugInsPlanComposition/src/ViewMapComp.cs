@@ -386,7 +386,7 @@ namespace Torvolio.PlugIns.PlanComposition {
 
          // Invalidate repaints the whole child rectangle through the form's normal paint path
          // instead of drawing directly.
-         if (reason == ViewUpdateReason.Invalidate) {
+         if (reason == ViewUpdateReason.InvalidateView) {
             System.Drawing.Rectangle r = this.planChild.ChildRect;
             viewForm.Invalidate(r);
             viewForm.Update();
@@ -414,13 +414,13 @@ namespace Torvolio.PlugIns.PlanComposition {
             case ViewUpdateReason.Normal:
                base.UpdateView(reason, viewMap, graphics);
                break;
-            case ViewUpdateReason.New:
+            case ViewUpdateReason.ChangeInView:
                base.UpdateView(reason, viewMap, graphics);
                break;
             case ViewUpdateReason.Wait:
                base.UpdateView(reason, viewMap, graphics);
                break;
-            case ViewUpdateReason.Repaint:
+            case ViewUpdateReason.InvalidateView:
                base.UpdateView(reason, viewMap, graphics);
                break;
             default:

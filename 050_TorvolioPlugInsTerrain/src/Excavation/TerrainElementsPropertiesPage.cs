@@ -94,10 +94,10 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       var excavationProperties = Data as ExcavationProperties;
       if (excavationProperties != null)
       {
-        if (excavationProperties.ExcavationItems == null)
-          excavationProperties.CreateExcavationItems();
+        if (excavationProperties.Excavationelements2 == null)
+          { excavationProperties.SetExcavationelements(); excavationProperties.SetExcavationelements2(); }
         // Get the excavation list.
-        List<ExcavationItem> list = excavationProperties.ExcavationItems;
+        List<ExcavationItem> list = excavationProperties.Excavationelements2;
         BFoil bFoil = null;
         // The foil of the last terrain found is used; without any terrain the tree stays empty.
         foreach (IBaseObject baseObject in Application.ActiveDocument.FoilShell.BaseObjectList)
@@ -128,7 +128,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
           }
 
           excavationProperties.Preview3DElements = torvolioPreview;
-          excavationProperties.UpdatePreviewElements();
+          excavationProperties.DoElementPre();
           selectedExcavationColor = new Color4(Color.Red);
           unselectedColor = new Color4(Color.LightGray);
           selectedMainColor = new Color4(Color.LightGreen);
@@ -297,7 +297,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       var excavationProperties = Data as ExcavationProperties;
       if (excavationProperties != null)
       {
-        excavationProperties.TerrainNode.Visible = !chkHideTerrain.Checked;
+        excavationProperties.PreviewNode2.Visible = !chkHideTerrain.Checked;
         torvolioPreview.Refresh();
       }
     }

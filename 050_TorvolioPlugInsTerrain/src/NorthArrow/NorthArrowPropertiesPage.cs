@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
     private NorthArrowProperties northArrowProperties;
     private BSymbol symbol;
     private V2DObjectList backgroundObjects;
-    private V2DObjectCollList northArrowObjects;
+    private V2DObjectList northArrowObjects;
     private Matrix4 transformation;
     private CheckBox checkProportional;
     private double[] originalSize;
@@ -286,7 +286,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
         if (pair.Key is BNorthArrow)
         {
           // Show the north arrow highlighted.
-          northArrowObjects = new V2DObjectCollList();
+          northArrowObjects = new V2DObjectList();
           foreach (V2DObject v2DObject in objects)
           {
             // Clones get their own line properties, so turning them green leaves the document's

@@ -202,7 +202,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
                 // Each pass sweeps the fence profile along the whole DrawPoly, not only along edge
                 // i.
-                solid1.Sweep(poly2, DrawPoly, projectionPlanes);
+                solid1.Sweep(poly2, DrawPoly, projectionPlanes, 0, 0, 0, 0);
 
 
                 if (i > 0)

@@ -88,7 +88,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			}
 			else
 			{
-				InitializePage();
+				InitializeComponent();
 			}
 		}
 
@@ -510,7 +510,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		{
 			base.PostInitialize();
 
-			InitializePage();
+			InitializeComponent();
 		}
 
 		private void numWidth_ValueChanged(object sender, EventArgs e)

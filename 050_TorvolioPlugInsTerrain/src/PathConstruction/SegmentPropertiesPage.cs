@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 preInitialized = true;
 
                 ResourceManager resources =
-                    new ResourceManager(typeof(ViewPointPropertiesPage));
+                    new ResourceManager(typeof(SegmentPropertiesPage));
 
                 preInitSize = (Size)(resources.GetObject("$this.Size"));
                 preInitText = resources.GetString("$this.Text");

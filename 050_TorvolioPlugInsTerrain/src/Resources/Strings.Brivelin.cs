@@ -46,6 +46,24 @@ namespace Torvolio.PlugIns.Terrain.Resources {
             }
         }
         
+        internal static string strHeight {
+            get {
+                return ResourceManager.GetString("strHeight", resourceCulture);
+            }
+        }
+        
+        internal static string strLength {
+            get {
+                return ResourceManager.GetString("strLength", resourceCulture);
+            }
+        }
+        
+        internal static string strWidth {
+            get {
+                return ResourceManager.GetString("strWidth", resourceCulture);
+            }
+        }
+        
         internal static string aecMatTerrain {
             get {
                 return ResourceManager.GetString("aecMatTerrain", resourceCulture);

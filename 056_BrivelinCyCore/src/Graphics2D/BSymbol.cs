@@ -194,8 +194,14 @@ namespace Torvolio.CyCore.Graphics2D
 			Matrix4 matrix = this.GetSymbolMatrix();
 			matrix *= viewMan.Transform.Inverse();
 			list.Transform(matrix);
+			SymbolProperties props = this.Props;
 			foreach (V2DObject v2dObject in list)
 			{
+				// The line and fill of the properties replace those of the objects.
+				if (props != null && props.LineProps != null && v2dObject.LineProps != null)
+					v2dObject.LineProps.CopyValuesFrom(props.LineProps);
+				if (props != null && props.FillProps != null && v2dObject.FillProps != null)
+					v2dObject.FillProps.CopyValuesFrom(props.FillProps);
 				viewMan.InsertV2DObject(this, v2dObject);
 			}
 		}

@@ -58,6 +58,12 @@ namespace Torvolio.CyCore.Graphics2D
       _KeepAspectRatio = info.GetBoolean("bAspectRatio");
       _KeepWidth = info.GetBoolean("bKeepWidth");
     }
+    // Version 2 adds the line and fill that replace those of the symbol's objects.
+    if( DataVersion >= 2)
+    {
+      _LineProps = (Torvolio.CyGUI.Drawing.LineProperties)info.GetValue("LineProps", typeof(Torvolio.CyGUI.Drawing.LineProperties));
+      _FillProps = (Torvolio.CyGUI.Drawing.FillProperties)info.GetValue("FillProps", typeof(Torvolio.CyGUI.Drawing.FillProperties));
+    }
 
   }
   #endregion
@@ -110,12 +116,12 @@ namespace Torvolio.CyCore.Graphics2D
   #region GetObjectData
 
   /// <summary>
-  /// Always written as version 1 so that the deserialization constructor reads the aspect flags
-  /// back.
+  /// Always written as version 2 so that the deserialization constructor reads the aspect flags
+  /// and the replacing line and fill back.
   /// </summary>
   public override void GetObjectData (SerializationInfo info, StreamingContext context)
   {
-    DataVersion = 1;
+    DataVersion = 2;
     
     base.GetObjectData(info, context);
 
@@ -124,6 +130,8 @@ namespace Torvolio.CyCore.Graphics2D
     info.AddValue("Angle", _Angle);
     info.AddValue("bAspectRatio", _KeepAspectRatio);
     info.AddValue("bKeepWidth", _KeepWidth);
+    info.AddValue("LineProps", _LineProps);
+    info.AddValue("FillProps", _FillProps);
   }
   #endregion
 
@@ -131,6 +139,47 @@ namespace Torvolio.CyCore.Graphics2D
 
 
   #region public properties
+
+  /// <summary>
+  /// The line the symbol's objects are drawn with instead of their own; null: their own.
+  /// </summary>
+  public Torvolio.CyGUI.Drawing.LineProperties LineProps
+  {
+    get { return _LineProps; }
+    set { _LineProps = value; }
+  }
+
+  /// <summary>
+  /// The fill the symbol's filled objects are drawn with instead of their own; null: their own.
+  /// </summary>
+  public Torvolio.CyGUI.Drawing.FillProperties FillProps
+  {
+    get { return _FillProps; }
+    set { _FillProps = value; }
+  }
+
+  /// <summary>
+  /// The positions (in the symbol's object list) of the objects of the symbol these properties
+  /// belong to whose fill is empty; none without a symbol.
+  /// </summary>
+  public System.Collections.Generic.List<int> EmptyFillPropsIndizies
+  {
+    get
+    {
+      System.Collections.Generic.List<int> indices = new System.Collections.Generic.List<int>();
+      BSymbol symbol = this.Parent as BSymbol;
+      if (symbol != null)
+      {
+        for (int i = 0; i < symbol.V2DObjects.Count; i++)
+        {
+          Torvolio.CyGUI.Drawing.FillProperties fill = symbol.V2DObjects[i].FillProps;
+          if (fill != null && fill.FillStyle == Torvolio.CyGUI.Drawing.FillStyle.Empty)
+            indices.Add(i);
+        }
+      }
+      return indices;
+    }
+  }
 
   #region Width
 
@@ -322,6 +371,8 @@ namespace Torvolio.CyCore.Graphics2D
     dest._KeepAspectRatio = _KeepAspectRatio;
     dest._KeepWidth = _KeepWidth;
     dest._WithScaling = _WithScaling;
+    dest._LineProps = _LineProps != null ? new Torvolio.CyGUI.Drawing.LineProperties(_LineProps) : null;
+    dest._FillProps = _FillProps != null ? (Torvolio.CyGUI.Drawing.FillProperties)_FillProps.Clone() : null;
   }
   #endregion
   /************************************************************************/
@@ -336,6 +387,8 @@ namespace Torvolio.CyCore.Graphics2D
   private bool _KeepWidth;
 
   private bool _WithScaling = true;
+  private Torvolio.CyGUI.Drawing.LineProperties _LineProps;
+  private Torvolio.CyGUI.Drawing.FillProperties _FillProps;
 #endregion
 
 }// class SymbolProperties

@@ -330,6 +330,12 @@ namespace Torvolio.CyCore.Tools
 			}
 		}
 
+		/// <summary>
+		/// While set, the view's snapping leaves the tool's point where the tool put it (a tool
+		/// that found its own place for the point, e.g. on a wall, sets it).
+		/// </summary>
+		public bool SuppressSnapping { get; set; }
+
 
 		public virtual Vector3 ToggleOffset
 		{
@@ -1883,7 +1889,7 @@ namespace Torvolio.CyCore.Tools
 			// 3D Construction
 
 			IViewMapGeo viewMapGeo = currentViewMap as IViewMapGeo;
-			if (viewMapGeo != null)
+			if (viewMapGeo != null && !SuppressSnapping)
 			{
 				if (viewMapGeo.Snap(currentPoint, snapInfo) && KeepSnapsOnObject(snapInfo))
 				{

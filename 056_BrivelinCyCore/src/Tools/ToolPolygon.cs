@@ -51,6 +51,14 @@ namespace Torvolio.CyCore.Tools
 			this.cursor = new CursorStandard(this, crossWireOnly ? CursorStandard.CursorType.CrossWire : CursorStandard.CursorType.RubberLine);
 		}
 
+		/// <summary>
+		/// The number of points taken so far.
+		/// </summary>
+		public int Count
+		{
+			get { return this.poly.PointCount; }
+		}
+
 		public PolyType Type
 		{
 			get { return this.polyType; }

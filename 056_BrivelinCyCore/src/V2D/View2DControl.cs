@@ -14,7 +14,7 @@ namespace Torvolio.CyCore.V2D
 	/// control; mouse and key input reach the control's events and, with
 	/// <see cref="UserInteraction"/>, the view map (the mouse wheel zooms with <see cref="AllowZoom"/>).
 	/// </summary>
-	public class View2DControl : UserControl
+	public class View2DControl : UserControl, System.ComponentModel.ISupportInitialize
 	{
 		/// <summary>
 		/// The view of the control's view map: a borderless form without title hosted in the
@@ -191,6 +191,17 @@ namespace Torvolio.CyCore.V2D
 		/// Raised once the view is set up (on load).
 		/// </summary>
 		public event EventHandler Loaded;
+
+		/// <summary>
+		/// Raised when the mouse goes down or moves in the view, before the view map handles it.
+		/// </summary>
+		public event MouseEventHandler ViewMap_MouseDown;
+		public event MouseEventHandler ViewMap_MouseMove;
+
+		/// <summary>
+		/// Raised when the mouse goes up in the view, after the view map handled it.
+		/// </summary>
+		public event MouseEventHandler AfterViewMap_MouseUp;
 
 		public View2DControl()
 		{
@@ -467,6 +478,22 @@ namespace Torvolio.CyCore.V2D
 			this.updateLock++;
 		}
 
+		/// <summary>
+		/// The designer's initialization begins: the view is not redrawn until <see cref="EndInit"/>.
+		/// </summary>
+		public void BeginInit()
+		{
+			this.DisableUpdate();
+		}
+
+		/// <summary>
+		/// The designer's initialization ends: the view is redrawn.
+		/// </summary>
+		public void EndInit()
+		{
+			this.EnableUpdate(true);
+		}
+
 		public void EnableUpdate()
 		{
 			this.EnableUpdate(true);
@@ -552,6 +579,7 @@ namespace Torvolio.CyCore.V2D
 			{
 				case 0:
 					OnMouseDown(e);
+					ViewMap_MouseDown?.Invoke(sender, e);
 					if (this.userInteraction && this.viewMap != null)
 					{
 						this.viewMap.OnMouseDown(sender, e);
@@ -559,6 +587,7 @@ namespace Torvolio.CyCore.V2D
 					break;
 				case 1:
 					OnMouseMove(e);
+					ViewMap_MouseMove?.Invoke(sender, e);
 					if (this.userInteraction && this.viewMap != null)
 					{
 						this.viewMap.OnMouseMove(sender, e);
@@ -570,6 +599,7 @@ namespace Torvolio.CyCore.V2D
 					{
 						this.viewMap.OnMouseUp(sender, e, null);
 					}
+					AfterViewMap_MouseUp?.Invoke(sender, e);
 					break;
 				default:
 					OnMouseWheel(e);

@@ -174,7 +174,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 							// The child's view object is removed from the document before the
 							// child itself, and with NoUndo, so the removal leaves no undo
 							// entries.
-							bPlanChild.Document.Remove(bViewPlanChild, Document.UndoMode.NoUndo);
+							bPlanChild.Document.Remove(bViewPlanChild, Document.UndoMode.None);
 						}
 						bPlanChild.Remove();
 						RemoveBaseObject(bPlanChild);
@@ -256,7 +256,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					props.Scale = viewMan.Scale;
 				}
 
-				view = Application.MDIParent.RecreateView(Document, viewMan, viewGuid, formProps, activeFoilGuid, this);
+				view = CyCore.Application.MDIParent.RecreateView(Document, viewMan, viewGuid, formProps, activeFoilGuid, this);
 
 				Icon icon = ResourceHelper.LoadIcon("symPlanSmall", 16, 16);
 				Form form = view.ViewMap.ViewForm as Form;
@@ -293,8 +293,8 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 			IList pages = AddDialogPages(args);
 			
 			// Applying data or defaults on one page applies all pages.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.DataEventAppliesAll;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.DataEventAppliesAll;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.AllPages;
 
 			return pages;
 		}

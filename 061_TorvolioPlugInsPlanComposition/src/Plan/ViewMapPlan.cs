@@ -277,21 +277,21 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					}
 				}
 				break;
-			case ViewUpdateReason.CursorReplace:
+			case ViewUpdateReason.ReplaceCursor:
 				if (!flag || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.ReplaceCursor(graphics, this);
 					return;
 				}
 				break;
-			case ViewUpdateReason.CursorDraw:
+			case ViewUpdateReason.DrawCursor:
 				if (!flag || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.DrawCursor(graphics, this);
 					return;
 				}
 				break;
-			case ViewUpdateReason.CursorDrawOld:
+			case ViewUpdateReason.DrawOldCursor:
 				if (!flag || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.DrawOldCursor(graphics, this);

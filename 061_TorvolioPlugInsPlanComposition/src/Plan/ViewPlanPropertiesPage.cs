@@ -64,11 +64,11 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
             // While a pass is running, further calls return WaitingForCompletion instead of
             // overwriting the values.
             if (updatingDialogData)
-                return UpdateDialogDataResult.WaitingForCompletion;
+                return UpdateDialogDataResult.NoOperation;
 
             ViewPlanProperties vp = Data as ViewPlanProperties;
             if (vp == null)
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
 
             updatingDialogData = true;
 
@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                     vp.Scale = numScale.Value;
                 else
                     vp.Scale = scaleValues[index];
-                result = UpdateDialogDataResult.ValueChanged;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                 // which holds the value, is the one read back.
                 if (cboScale.SelectedIndex < 0)
                     chkScaleEdit.Checked = true;
-                result = UpdateDialogDataResult.ValueEqualized;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             // Exactly one of the two scale inputs is enabled, following the check box, after
             // either direction of update.

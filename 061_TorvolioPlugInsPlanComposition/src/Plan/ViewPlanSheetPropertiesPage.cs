@@ -133,11 +133,11 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
             // Guards against re-entry while controls are being set, e.g. through
             // cboISOFormats_SelectedIndexChanged.
             if (updatingDialogData)
-                return UpdateDialogDataResult.WaitingForCompletion;
+                return UpdateDialogDataResult.NoOperation;
 
             ViewPlanSheetProperties props = Data as ViewPlanSheetProperties;
             if (props == null)
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
 
             updatingDialogData = true;
 
@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                 // ISO or Printer sources.
                 numWidth.Value = sheetSize.Width;
                 numHeight.Value = sheetSize.Height;
-                result = UpdateDialogDataResult.ValueChanged;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                 // OnNonVisualParamChanged.
                 linePropertiesPreview1.LineProperties = props.LineProps;
                 chkShowSheet.Checked = props.ShowSheet;
-                result = UpdateDialogDataResult.ValueEqualized;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             updatingDialogData = false;
             return result;

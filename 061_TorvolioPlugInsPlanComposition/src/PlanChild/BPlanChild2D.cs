@@ -325,13 +325,13 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             switch (nameCase)
             {
                 case TypeNameCase.Singular:
-                    return ResourceHelper.GetString("strPlanChild2DSingular");
+                    return Torvolio.PlugIns.PlanComposition.ResourceHelper.GetString("strPlanChild2DSingular");
 
                 case TypeNameCase.Plural:
-                    return ResourceHelper.GetString("strPlanChild2DPlural");
+                    return Torvolio.PlugIns.PlanComposition.ResourceHelper.GetString("strPlanChild2DPlural");
 
                 case TypeNameCase.Genitive:
-                    return ResourceHelper.GetString("strPlanChild2DGenitive");
+                    return Torvolio.PlugIns.PlanComposition.ResourceHelper.GetString("strPlanChild2DGenitive");
 
                 default:
                     return base.GetTypeName(nameCase);
@@ -687,7 +687,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                 //
                 PlanChildProps.P1 = wcMin;
                 PlanChildProps.P2 = wcMax;
-                vmpChild.UpdateView(ViewUpdateReason.ViewReset, vmpChild);
+                vmpChild.UpdateView(ViewUpdateReason.InvalidateView, vmpChild);
                 return;
             }
             // else
@@ -749,7 +749,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
 
             // step 2, create bview
             // get ref foil's storey's name
-            string foilName = ResourceHelper.GetString("strPlanChild")
+            string foilName = Torvolio.PlugIns.PlanComposition.ResourceHelper.GetString("strPlanChild")
                 + " " + this.objectGuid.ToString();
             // create new ViewFoil using stories parent view
             BViewPlanChild newFoil =
@@ -872,7 +872,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             // step 2, create bview
             // get ref foil's storey's name
-            string foilName = ResourceHelper.GetString("strPlanChild")
+            string foilName = Torvolio.PlugIns.PlanComposition.ResourceHelper.GetString("strPlanChild")
                 + " " + this.objectGuid.ToString();
             // The working plane passes through the origin, with the normal taken from the given
             // view manager's plane.

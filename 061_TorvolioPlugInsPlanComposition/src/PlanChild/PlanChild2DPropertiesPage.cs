@@ -59,12 +59,12 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 			if (updatingDialogData) {
 				// While the flag is set, any nested call, such as one from a control event raised
 				// while controls are being set, returns at once.
-				return UpdateDialogDataResult.Undefined;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			PlanChild2DProperties castedDlgData = Data as PlanChild2DProperties;
 			if (castedDlgData == null) {
-				return UpdateDialogDataResult.DialogDataUnassigned;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			// The section group is shown only for section views.
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 					castedDlgData.EnhancedHiddenLine = chkEnhancedHiddenLine.Checked;
 				}
 
-				result = UpdateDialogDataResult.ControlsUpdated;
+				result = UpdateDialogDataResult.DialogUpdated;
 			} // if update requested
 			else {
 				// Setting controls ...
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 					chkSectionHiddenLine.Checked = castedDlgData.SectionHiddenLine;
 					chkEnhancedHiddenLine.Checked = castedDlgData.EnhancedHiddenLine;
 				}
-				result = UpdateDialogDataResult.DataStructureUpdated;
+				result = UpdateDialogDataResult.DataValidated;
 			} // if setting controls
 
 			// this code is executed either way

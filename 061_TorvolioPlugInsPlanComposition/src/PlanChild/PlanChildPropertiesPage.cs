@@ -13,14 +13,14 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             // Loading the controls fires their change events, which can call back here; the flag
             // stops that re-entry.
             if (updatingDialogData)
-                return UpdateDialogDataResult.Ok;
+                return UpdateDialogDataResult.NoOperation;
 
             PlanChildProperties planchildDialogData = Data as PlanChildProperties;
 
             // Data of any other type cannot be mapped to these controls, so the call fails without
             // touching the data.
             if (planchildDialogData == null)
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
 
             updatingDialogData = true;
 
@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                 planchildDialogData.ShowFrame = chkShowFrame.Checked;
                 planchildDialogData.PlanChildName = edtName.Text;
 
-                result = UpdateDialogDataResult.WrittenToData;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                  linePropertiesPreview1.LineProperties = planchildDialogData.LineProps;
                  chkShowFrame.Checked = planchildDialogData.ShowFrame;
 
-                 result = UpdateDialogDataResult.ReadFromData;
+                 result = UpdateDialogDataResult.DialogUpdated;
             }
 
             // The flag is not reset if a setter throws, and later calls would then return Ok

@@ -29,7 +29,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       BFoil foil,
       string undoText,
       BPlanChild planChild)
-      : base(doc, foil, undoText, null, ExclusiveMode.Off)
+      : base(doc, foil, undoText, null, ExclusiveMode.Nestable)
     {
       if (planChild == null)
       {
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       // The moved frame becomes the active plan child of its map.
       this.planChild.ViewMap.ActivePlanChild = this.planChild;
 
-      return Result.Completed;
+      return Result.Done;
     }
 
     /// <inheritdoc cref="ISnapableTool.SnapSource"/>

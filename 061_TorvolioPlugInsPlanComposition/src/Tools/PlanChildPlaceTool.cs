@@ -32,7 +32,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       BFoil foil,
       string undoText,
       ViewMap2D viewMap)
-      : base(doc, foil, undoText, null, ExclusiveMode.Off)
+      : base(doc, foil, undoText, null, ExclusiveMode.Nestable)
     {
       if (viewMap == null)
       {
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       this.document.InsertExclusively(o, this.StartViewMap, this.undoText);
       
       // A single point completes the tool.
-      return Result.Completed;
+      return Result.Done;
     }
 
     /// <inheritdoc cref="Tool.IsContextValid(IViewMapGeo)"/>

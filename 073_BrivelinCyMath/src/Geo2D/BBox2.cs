@@ -204,6 +204,17 @@ namespace Torvolio.CyMath.Geo2D
       max.Translate(d, d);
     }
 
+    /// <summary>
+    /// Scales the box about the origin, by factor.x along x and factor.y along y.
+    /// </summary>
+    public void Scale(Vector2 factor)
+    {
+      min.x *= factor.x;
+      min.y *= factor.y;
+      max.x *= factor.x;
+      max.y *= factor.y;
+    }
+
     public void Translate(double dx, double dy)
     {
       min.Translate(dx, dy);

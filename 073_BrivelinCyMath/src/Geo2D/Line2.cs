@@ -267,6 +267,16 @@ namespace Torvolio.CyMath.Geo2D
     }
 
     /// <summary>
+    /// Point at the given distance from p1 in direction of p2, moved off the line by offset at a
+    /// right angle (positive: to the left of p1-&gt;p2).
+    /// </summary>
+    public Vector2 CreatePerpendicularPointInDistance(double distance, double offset)
+    {
+      Vector2 d = GetDirection(true);
+      return new Vector2(p1.x + d.x * distance - d.y * offset, p1.y + d.y * distance + d.x * offset);
+    }
+
+    /// <summary>
     /// Point at parameter lambda (0 = p1, 1 = p2).
     /// </summary>
     public Vector2 CreateCollinearPointEx(double lambda)

@@ -57,7 +57,7 @@ namespace PowerPlacement
             {
                 // This constructor takes the local bounds of the mesh, while the constructor
                 // taking an object uses world bounds.
-                this.boundingBoxObject = new BBox2(new Vector2(bMeshObject.VisuObject.LocalBounds.BoxMin), new Vector2(bMeshObject.VisuObject.LocalBounds.BoxMax));
+                this.boundingBoxObject = new BBox2(new Vector2(bMeshObject.GetVisualizationObject().LocalBounds.BoxMin), new Vector2(bMeshObject.GetVisualizationObject().LocalBounds.BoxMax));
             }
             else
             {
@@ -112,7 +112,7 @@ namespace PowerPlacement
 
             if (this.dragObject is BMeshObject bMeshObject)
             {
-                this.boundingBoxObject = new BBox2(new Vector2(bMeshObject.VisuObject.WorldBounds.BoxMin), new Vector2(bMeshObject.VisuObject.WorldBounds.BoxMax));
+                this.boundingBoxObject = new BBox2(new Vector2(bMeshObject.GetVisualizationObject().WorldBounds.BoxMin), new Vector2(bMeshObject.GetVisualizationObject().WorldBounds.BoxMax));
             }
             else
             {
@@ -140,7 +140,9 @@ namespace PowerPlacement
             Vector3 vector = new Vector3(this.currentPoint);
             base.UpdateCurrentFields(newViewMap, newMousePosX, newMousePosY);
             this.PlaceObjectResult = new PlacementState();
-            SnapToWalls(this, this.boundingBoxObject, this.listWallcontours, ref this.angle, this.otherObjects, this.dragObject, this.PlaceObjectResult, vector);
+            double angle = this.Angle;
+            SnapToWalls(this, this.boundingBoxObject, this.listWallcontours, ref angle, this.otherObjects, this.dragObject, this.PlaceObjectResult, vector);
+            this.Angle = angle;
         }
 
         /// <summary>

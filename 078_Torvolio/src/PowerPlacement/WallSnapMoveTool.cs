@@ -51,7 +51,7 @@ namespace PowerPlacement
 			BMeshObject bMeshObject = moveObject as BMeshObject;
 			if (bMeshObject != null)
 			{
-				mp_symbolbb = new BBox2(new Vector2(bMeshObject.VisuObject.LocalBounds.BoxMin), new Vector2(bMeshObject.VisuObject.LocalBounds.BoxMax));
+				mp_symbolbb = new BBox2(new Vector2(bMeshObject.GetVisualizationObject().LocalBounds.BoxMin), new Vector2(bMeshObject.GetVisualizationObject().LocalBounds.BoxMax));
 			}
 			else if (moveObject is PowerSymbol powerSymbol)
 			{
@@ -149,7 +149,7 @@ namespace PowerPlacement
 						{
 							// When a neighbour was snapped to, the link is added if the placement
 							// is vertical and removed otherwise.
-							mp_placementState.RefSymbol?.ChangeWallInfo(powerSymbol, mp_placementState.Vertical ? PowerSymbolChangeReason.New : PowerSymbolChangeReason.Delete, mp_placementState.Index);
+							mp_placementState.RefSymbol?.ChangeWallInfo(powerSymbol, mp_placementState.Vertical ? PowerSymbolChangeReason.AddVertical : PowerSymbolChangeReason.Delete, mp_placementState.Index);
 						}
 						else if (powerSymbol.WallInfo?.OtherSymbols.Count > 0)
 						{
@@ -180,7 +180,7 @@ namespace PowerPlacement
 				var vector3List3 = new Vector3List(transformableObjects.Count);
 				// Several objects are each constrained on their own and then moved in one call, so
 				// they share one undo step.
-				foreach (MultiSelection.MultiSelectionModification transformableObject in transformableObjects)
+				foreach (Torvolio.CyCore.Tools.MultiSelection.MultiSelectionModification transformableObject in transformableObjects)
 				{
 					var other2 = new Vector3(translation);
 					var vector7 = transformableObject.MutationOrigin + other2;

@@ -67,7 +67,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (object o in rafters.Rays)
                 {
                     RayXYZ ray = o as RayXYZ;
-                    IxreTiaAxisInfo bri = ray.Tag as IxreTiaAxisInfo;
+                    ab.RafterBeamInfo bri = ray.Tag as ab.RafterBeamInfo;
                     if (bri != null && bri.parentCrease != null)
                     {
                         Crease rrc = bri.parentCrease.CreaseProperties.Data;
@@ -116,7 +116,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 RayXYZ ray = rafters.Item(pos);
                 double maxZ = Math.Max(ray.Org.z, ray.Org.z + ray.Dir.z);
                 double minZ = Math.Min(ray.Org.z, ray.Org.z + ray.Dir.z);
-                IxreTiaAxisInfo bri = ray.Tag as IxreTiaAxisInfo;
+                ab.RafterBeamInfo bri = ray.Tag as ab.RafterBeamInfo;
                 if (bri != null && bri.parentCrease != null)
                 {
                     Crease rrc = bri.parentCrease.CreaseProperties.Data;

@@ -27,7 +27,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             try
             {
-                IxreTiaAxisInfo bri = ax.Tag as IxreTiaAxisInfo;
+                ab.RafterBeamInfo bri = ax.Tag as ab.RafterBeamInfo;
                 return bri.axisEdgeRefs;
             }
             catch (Exception ex)
@@ -59,7 +59,7 @@ namespace FenviVan.MelvaTix.IxreTia
             try
             {
                 axis = n.Tag as RayXYZ;
-                IxreTiaAxisInfo bri = axis.Tag as IxreTiaAxisInfo;
+                ab.RafterBeamInfo bri = axis.Tag as ab.RafterBeamInfo;
                 edRef = bri.axisEdgeRefs;
                 // Returns false, with the out values possibly partly set, when there is no edge
                 // reference or when the tag lookup fails.

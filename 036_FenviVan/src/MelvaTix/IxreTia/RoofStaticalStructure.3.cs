@@ -3,7 +3,6 @@ using System.Linq;
 using System.Drawing;
 using System.Windows.Forms;
 
-using ab = FenviVan.MelvaTix.Elements.Beams;
 using u = FenviVan.MelvaTix.Elements.Roof;
 
 using Torvolio.CyCore;
@@ -364,9 +363,9 @@ namespace FenviVan.MelvaTix.IxreTia
 
          foreach (IBaseObject element in b)
             {
-            ab.BeamRafter parentBeam = (ab.BeamRafter) element;
+            BeamRafter parentBeam = (BeamRafter) element;
 
-            Axis axis = new Axis();
+            ab.RafterBeamInfo axis = new ab.RafterBeamInfo();
             axis.parentBeam = parentBeam;
 
             Matrix34 m = parentBeam.Bough.ComputeGlobalMatrix() * a.SectionAxisXLocalMatrix;
@@ -421,9 +420,9 @@ namespace FenviVan.MelvaTix.IxreTia
 
          foreach (IBaseObject element in b)
             {
-            ab.BeamRafter parentBeam = (ab.BeamRafter) element;
+            BeamRafter parentBeam = (BeamRafter) element;
 
-            Axis axis = new Axis();
+            ab.RafterBeamInfo axis = new ab.RafterBeamInfo();
             axis.parentBeam = parentBeam;
 
             Matrix34 m = parentBeam.Bough.ComputeGlobalMatrix() * a.SectionAxisXLocalMatrix;
@@ -492,11 +491,11 @@ namespace FenviVan.MelvaTix.IxreTia
                {
                bool isSameBeam = false;
 
-               Axis ax = r.Tag as Axis;
+               ab.RafterBeamInfo ax = r.Tag as ab.RafterBeamInfo;
 
                foreach (object r2 in relevantrays.Rays)
                   {
-                  Axis ax2 = (r2 as RayXYZ).Tag as Axis;
+                  ab.RafterBeamInfo ax2 = (r2 as RayXYZ).Tag as ab.RafterBeamInfo;
 
                   if (ax.parentBeam != null)
                      {
@@ -517,7 +516,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
          foreach (Object o in relevantrays.Rays)
             {
-            Axis ax = (o as RayXYZ).Tag as Axis;
+            ab.RafterBeamInfo ax = (o as RayXYZ).Tag as ab.RafterBeamInfo;
             beams.Add(ax.parentBeam);
             }
 
@@ -571,7 +570,7 @@ namespace FenviVan.MelvaTix.IxreTia
                      if (((Vector3) roofEdge == (Vector3) ax.mEdgeOnBegin) ||
                          ((Vector3) roofEdge == (Vector3) ax.mEdgeOnEnd))
                         {
-                        Axis raydata = raw.Tag as Axis;
+                        ab.RafterBeamInfo raydata = raw.Tag as ab.RafterBeamInfo;
                         saws.Add(raydata.ncNode);
 
                         if (roofEdge.Info != null)
@@ -603,7 +602,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
             foreach (Object o in rafterAxes.Rays)
                {
-               Axis axis = (o as RayXYZ).Tag as Axis;
+               ab.RafterBeamInfo axis = (o as RayXYZ).Tag as ab.RafterBeamInfo;
 
                if ((axis != null) && (axis.parentBeam != null))
                   {
@@ -659,11 +658,11 @@ namespace FenviVan.MelvaTix.IxreTia
                         if (BatiAxisOverlaps(denyRay , c , true , 0.005) == null)
                            {
                            RayXYZ newRay = RayXYZ.TransCoordinates(denyRay , m);
-                           Axis oldAxisData = denyRay.Tag as Axis;
+                           ab.RafterBeamInfo oldAxisData = denyRay.Tag as ab.RafterBeamInfo;
 
                            // Each clipped piece gets fresh axis data so it carries the surface
                            // that produced it, while keeping its beam.
-                           Axis newData = new Axis();
+                           ab.RafterBeamInfo newData = new ab.RafterBeamInfo();
                            newData.parentBeam = oldAxisData.parentBeam;
                            newData.parentSurface = ar;
 
@@ -699,7 +698,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                      if ((edge1 != ((Vector3) null)) || (edge2 != ((Vector3) null)))
                         {
-                        (denyRay.Tag as Axis).axisEdgeRefs = new AxisEdgeRef(edge1 , edge2);
+                        (denyRay.Tag as ab.RafterBeamInfo).axisEdgeRefs = new AxisEdgeRef(edge1 , edge2);
                         }
                      }
                   }
@@ -719,7 +718,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
             foreach (RayXYZ ray in b.Rays)
                {
-               if ((ray.Tag as Axis).ncNode != null)
+               if ((ray.Tag as ab.RafterBeamInfo).ncNode != null)
                   {
                   newRayz.Add(ray);
                   }
@@ -817,7 +816,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
             foreach (Object o in a.Rays)
                {
-               Axis axisData = (o as RayXYZ).Tag as Axis;
+               ab.RafterBeamInfo axisData = (o as RayXYZ).Tag as ab.RafterBeamInfo;
                axisData.ncNode.Movements.Add(new NcMovementTranslation(new Vector3(0.0 , 0.0 , levelZ)));
 
                axisData.ncNode.ComputeMovementsAndParameter();
@@ -890,7 +889,7 @@ namespace FenviVan.MelvaTix.IxreTia
       /// Builds a beam area over the rafter rays on surface c, spanning the outermost rafter edges,
       /// and adds one rafter per terminated axis. d is merged into the manual status flags.
       /// </summary>
-      internal ab.BaseBeamArea CreateBeamArea (RayXYZArray a , u.BaseRoofCrease b , CyRoofSurface c , int d)
+      internal BaseBeamArea CreateBeamArea (RayXYZArray a , u.BaseRoofCrease b , CyRoofSurface c , int d)
          {
          try
             {
@@ -907,22 +906,22 @@ namespace FenviVan.MelvaTix.IxreTia
                maxPos = Util.Max(maxPos , ray.Org.x + (0.5 * rafterWidth));
                }
 
-            ab.BeamDivideProperties property = new ab.BeamDivideProperties(ab.eDivideType.between_variable , typeof(ab.BaseBeamArea) , 0);
+            BeamDivideProperties property = new BeamDivideProperties(eDivideType.between_variable , typeof(BaseBeamArea) , 0);
             property.ManuelStatus |= d;
 
-            ab.ParamFieldDivider param = property.Divider;
+            ParamFieldDivider param = property.Divider;
             // Spacing example: 3 rays at x = 0, 600 and 1200 with width 80 span −40 to 1240,
             // giving (1280 − 80) / 3 = 400.
             param.AxisMeasure = (maxPos - minPos - rafterWidth) / a.Count;
             param.mStartPos = minPos;
             param.mEndPos = maxPos;
             param.mBeamHeight = rafterHeight;
-            ab.ParamFieldDivider paramField = param;
-            ab.ParamFieldDivider paramField2 = paramField;
+            ParamFieldDivider paramField = param;
+            ParamFieldDivider paramField2 = paramField;
             paramField.mBeamWidth = paramField2.mBeamWidthLeft = paramField2.mBeamWidthRight = rafterWidth;
             param.mAngleZ = 0;
 
-            ab.BaseBeamArea beamArea = new ab.BaseBeamArea(roof.Document , property , b.ParentSectionPlane);
+            BaseBeamArea beamArea = new BaseBeamArea(roof.Document , property , b.ParentSectionPlane);
             psurf.AddChildElement(beamArea , false);
             beamArea.ConstructSolidGeometry();
 
@@ -942,10 +941,10 @@ namespace FenviVan.MelvaTix.IxreTia
             // The generated area beams are passed as surface beams against an empty main list.
             foreach (Object data in TerminateBeams(b , bcoll1 , bcoll2 , terminatedRayz).Rays)
                {
-               Axis axis = (data as RayXYZ).Tag as Axis;
+               ab.RafterBeamInfo axis = (data as RayXYZ).Tag as ab.RafterBeamInfo;
 
-               ab.BaseNcBeamProperties beamProps1 = new ab.BaseNcBeamProperties(axis.parentBeam.BeamProperties , axis.ncNode);
-               ab.BeamRafter parentBeam = b.NewRafter(roof.Document , beamProps1);
+               BaseNcBeamProperties beamProps1 = new BaseNcBeamProperties(axis.parentBeam.BeamProperties , axis.ncNode);
+               BeamRafter parentBeam = b.NewRafter(roof.Document , beamProps1);
                beamArea.AddChildElement(parentBeam , false);
                }
             return beamArea;

@@ -641,10 +641,10 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     length += dRgt;
                 }
-                var tj = new k(eTrimmerLocation.top, tag.crease, tag.chimney, topJoint, layer);
-                var btmj = new k(eTrimmerLocation.bottom, tag.crease, tag.chimney, bottomJoint, layer);
-                var lftj = new k(eTrimmerLocation.left, tag.crease, tag.chimney, leftJoint, layer);
-                var rgtj = new k(eTrimmerLocation.right, tag.crease, tag.chimney, rightJoint, layer);
+                var tj = new TrimmerInfo(eTrimmerLocation.top, tag.crease, tag.chimney, topJoint, layer);
+                var btmj = new TrimmerInfo(eTrimmerLocation.bottom, tag.crease, tag.chimney, bottomJoint, layer);
+                var lftj = new TrimmerInfo(eTrimmerLocation.left, tag.crease, tag.chimney, leftJoint, layer);
+                var rgtj = new TrimmerInfo(eTrimmerLocation.right, tag.crease, tag.chimney, rightJoint, layer);
                 // Top and bottom trimmers sit half a width inside the opening's y bounds and run
                 // the full widened length along x.
                 rXYZ1 = new RayXYZ(false, new Vector3(x_start, bBox.max.y - (0.5 * trimmerWidth), 0), new Vector3(length, 0, 0),tj );
@@ -763,7 +763,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (NcNode node in objs)
                 {
                     RayXYZ rXYZ7 = node.Tag as RayXYZ;
-                    (rXYZ7.Tag as k).ncNode = node;
+                    (rXYZ7.Tag as TrimmerInfo).ncNode = node;
                     result.Add(rXYZ7);
                 }
             }

@@ -106,7 +106,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 // cut planes set below stay per piece and do not overwrite each other.
                 foreach ( RayXYZ axis in lineArray.Rays)
                 {
-                    CacheTiePieceData dlgCache = axis.Tag as CacheTiePieceData;
+                    ab.TiePieceInfo dlgCache = axis.Tag as ab.TiePieceInfo;
                     if ( dlgCache != null)
                         axis.Tag = dlgCache.CloneSpecial();
                 }
@@ -115,7 +115,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     // The tag is dereferenced without a null check. Every clipped axis is
                     // therefore expected to carry a CacheTiePieceData.
-                    CacheTiePieceData cache = axis.Tag as CacheTiePieceData;
+                    ab.TiePieceInfo cache = axis.Tag as ab.TiePieceInfo;
                     Line2 trimmerLine = new Line2( new Vector2( axis.Org), new Vector2( axis.End));
                     foreach ( Line2 ln in localCrease2Lines)
                     {
@@ -297,7 +297,7 @@ namespace FenviVan.MelvaTix.IxreTia
             try
             {
                 // Axes that have no CacheTiePieceData tag give null, and callers skip them.
-                CacheTiePieceData cache = axis.Tag as CacheTiePieceData;
+                ab.TiePieceInfo cache = axis.Tag as ab.TiePieceInfo;
                 if ( cache == null)
                     return null;
 
@@ -504,7 +504,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             // Bestehende Zangen sollen ggf. ersetzt werden
                             useAxisList.Add( newAxis);
 
-                            CacheTiePieceData cache = newAxis.Tag as CacheTiePieceData;
+                            ab.TiePieceInfo cache = newAxis.Tag as ab.TiePieceInfo;
                             if ( cache != null)
                             {
                                 // The matched existing tie piece is linked so that it gets updated
@@ -544,7 +544,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     NcNode tiePieceNewNode = TiePieceGetNcNode( newAxis);
                     if ( tiePieceNewNode != null)
                     {
-                        CacheTiePieceData cache = newAxis.Tag as CacheTiePieceData;
+                        ab.TiePieceInfo cache = newAxis.Tag as ab.TiePieceInfo;
                         BeamTiePiece existTiePiece = cache.parentTiePice;
 
                         // doubles makes sure each existing tie piece is updated at most once. Any

@@ -101,9 +101,9 @@ namespace FenviVan.MelvaTix.IxreTia
                     double axMinX = bBox.min.x;
                     double axMaxX = bBox.Width;
                     axisTop = new RayXYZ(false, new Vector3(axMinX, bBox.max.y - 0.5 * x, 0),
-                        new Vector3(axMaxX, 0, 0), new TrimmerAxisTag(eTrimmerLocation.top, serfaceP as CyRoofSurface));
+                        new Vector3(axMaxX, 0, 0), new ab.TrimmerInfo(eTrimmerLocation.top, serfaceP as CyRoofSurface));
                     axisBtm = new RayXYZ(false, new Vector3(axMinX, bBox.min.y + 0.5 * x, 0),
-                        new Vector3(axMaxX, 0, 0), new TrimmerAxisTag(eTrimmerLocation.bottom, serfaceP as CyRoofSurface));
+                        new Vector3(axMaxX, 0, 0), new ab.TrimmerInfo(eTrimmerLocation.bottom, serfaceP as CyRoofSurface));
                 }
 
                 Poly2 window = windowPs[i];
@@ -125,14 +125,14 @@ namespace FenviVan.MelvaTix.IxreTia
                     if (leftSpace > z)
                     {
                         axisLeft = new RayXYZ(false, new Vector3(wBox.min.x - 0.5 * z, cy, 0),
-                            new Vector3(0, h0, 0), new TrimmerAxisTag(eTrimmerLocation.left, serfaceP as CyRoofSurface));
+                            new Vector3(0, h0, 0), new ab.TrimmerInfo(eTrimmerLocation.left, serfaceP as CyRoofSurface));
 
                         if (AxisCrossesWindow(axisLeft, windowPs)) { axisLeft = null; }
                     }
                     if (rightSpace > z)
                     {
                         axisRight = new RayXYZ(false, new Vector3(wBox.max.x + 0.5 * z, cy, 0),
-                            new Vector3(0, h0, 0), new TrimmerAxisTag(eTrimmerLocation.right, serfaceP as CyRoofSurface));
+                            new Vector3(0, h0, 0), new ab.TrimmerInfo(eTrimmerLocation.right, serfaceP as CyRoofSurface));
                         if (AxisCrossesWindow(axisRight, windowPs)) { axisRight = null; }
                     }
                    
@@ -184,7 +184,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         {
                             axis.Org.CopyValuesFrom(newAxis.Org);
                             axis.Dir.CopyValuesFrom(newAxis.Dir);
-                            (axis.Tag as TrimmerAxisTag).axisEdgeRefs = axisInfo;
+                            (axis.Tag as ab.TrimmerInfo).axisEdgeRefs = axisInfo;
 
                             modifiedCreaseAxis++;
                         }
@@ -201,7 +201,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             axisInfo = new AxisEdgeReferences(rEdge1.Info.CrossReference, rEdge2.Info.CrossReference);
                             axis.Org.CopyValuesFrom(newAxis.Org);
                             axis.Dir.CopyValuesFrom(newAxis.Dir);
-                            (axis.Tag as TrimmerAxisTag).axisEdgeRefs = axisInfo;
+                            (axis.Tag as ab.TrimmerInfo).axisEdgeRefs = axisInfo;
 
                             modifiedCreaseAxis++;
                         }
@@ -338,7 +338,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (NcNode replaxis in replAxisMembers)
                 {
                     RayXYZ axis = (replaxis as NcNode).Tag as RayXYZ;
-                    (axis.Tag as TrimmerAxisTag).ncNode = replaxis;
+                    (axis.Tag as ab.TrimmerInfo).ncNode = replaxis;
                     if (crossEdgeRays != null) { crossEdgeRays.Add(axis); }
                 }
 

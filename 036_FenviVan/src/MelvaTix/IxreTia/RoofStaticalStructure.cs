@@ -54,7 +54,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				return null;
 			}
 			Torvolio.CyMath.Matrix34 matrix2 = Crease.GetPurAxisMatrix(purlin, tagCrease.CreaseProperties.Data) * matrix;
-			tag_IxreTiaPurlin tag = new tag_IxreTiaPurlin(prefix, matrix2, purlin, tagCrease, index);
+			ab.PurlinInfo tag = new ab.PurlinInfo(prefix, matrix2, purlin, tagCrease, index);
 			return new CyNcStruct.Lib3D.RayXYZ(false, matrix2.Origin, matrix2.MultNormalNotNormalize(new Torvolio.CyMath.Vector3(purLengthIn, 0.0, 0.0)), tag);
 		}
 
@@ -168,7 +168,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					cuttedPage2 = Torvolio.CyMath.Matrix34.Translation(0.0, 0.0 - purlin.Size.x, 0.0) * Torvolio.CyMath.Matrix34.FromTwoPoints(rayXYZ2.Org, rayXYZ2.End) * Torvolio.CyMath.Matrix34.Translation(0.0, 0.0, mPend.Origin.z);
 					mAxis = Torvolio.CyMath.Matrix34.Translation(0.0, 0.0 - purlin.Size.x / 2.0, 0.0) * Torvolio.CyMath.Matrix34.FromTwoPoints(rayXYZ2.Org, rayXYZ2.End) * Torvolio.CyMath.Matrix34.Translation(0.0, 0.0, mPend.Origin.z);
 				}
-				tag_IxreTiaPurlin tag2 = new tag_IxreTiaPurlin(3, cuttedPage2, purlin, ellipsedCrease, mAxis);
+				ab.PurlinInfo tag2 = new ab.PurlinInfo(3, cuttedPage2, purlin, ellipsedCrease, mAxis);
 				// This assignment changes the template itself, so every axis built from the same
 				// ridge template points to the last crease handled.
 				purlin.ParentCrease = (RoofCrease)_privateCreaseAdapter;
@@ -190,7 +190,7 @@ namespace FenviVan.MelvaTix.IxreTia
 		{
 			try
 			{
-				tag_IxreTiaPurlin tag_IxreTiaPurlin = ray1.Tag as tag_IxreTiaPurlin;
+				ab.PurlinInfo tag_IxreTiaPurlin = ray1.Tag as ab.PurlinInfo;
 				// The purlin's own crease is tried first; the other creases of the section are
 				// tried only when it yields fewer than two crossings.
 				if (FindSurfaceIntersections(ray1, lineSurfaces, ref interPoint, tag_IxreTiaPurlin.crease))
@@ -385,7 +385,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				Torvolio.CyMath.Vector3 vector = null;
 				foreach (CyNcStruct.Lib3D.RayXYZ ray in rays.Rays)
 				{
-					tag_IxreTiaPurlin tag_IxreTiaPurlin = ray.Tag as tag_IxreTiaPurlin;
+					ab.PurlinInfo tag_IxreTiaPurlin = ray.Tag as ab.PurlinInfo;
 					tag_IxreTiaPurlin.jointedAxisBegin = null;
 					tag_IxreTiaPurlin.jointedAxisBegin = null;
 					Torvolio.CyMath.Vector2 size = tag_IxreTiaPurlin.purlin.Size;
@@ -396,7 +396,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						{
 							continue;
 						}
-						tag_IxreTiaPurlin tag_IxreTiaPurlin2 = ray2.Tag as tag_IxreTiaPurlin;
+						ab.PurlinInfo tag_IxreTiaPurlin2 = ray2.Tag as ab.PurlinInfo;
 						Torvolio.CyMath.Vector2 size2 = tag_IxreTiaPurlin2.purlin.Size;
 						// Only purlins whose height ranges overlap within 0.001 are considered; a
 						// purlin whose bottom lies above this one's top, or whose top lies below
@@ -603,7 +603,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				CyNcStruct.Lib3D.RayXYZArray rayXYZArray2 = new CyNcStruct.Lib3D.RayXYZArray();
 				foreach (CyNcStruct.Lib3D.RayXYZ ray in rayXYZArray.Rays)
 				{
-					tag_IxreTiaPurlin tag_IxreTiaPurlin = ray.Tag as tag_IxreTiaPurlin;
+					ab.PurlinInfo tag_IxreTiaPurlin = ray.Tag as ab.PurlinInfo;
 					// Each axis is lengthened by 10 at both ends before clipping, so surface edges
 					// slightly outside the template length are still found.
 					Torvolio.CyMath.Vector3 vector = Torvolio.CyMath.Vector3.Normalize(ray.Dir) * 10.0;
@@ -661,7 +661,7 @@ namespace FenviVan.MelvaTix.IxreTia
 								Torvolio.CyMath.Vector3 vector5 = matrix.MultPoint(new Torvolio.CyMath.Vector3(interPoint[m4 + 1].x, interPoint[m4 + 1].y, ray2.Org.z));
 								Torvolio.CyRoof.CyRoofEdge cyRoofEdge3 = interPoint[m4].Tag as Torvolio.CyRoof.CyRoofEdge;
 								Torvolio.CyRoof.CyRoofEdge cyRoofEdge4 = interPoint[m4 + 1].Tag as Torvolio.CyRoof.CyRoofEdge;
-								tag_IxreTiaPurlin tag_IxreTiaPurlin2 = new tag_IxreTiaPurlin(tag_IxreTiaPurlin);
+								ab.PurlinInfo tag_IxreTiaPurlin2 = new ab.PurlinInfo(tag_IxreTiaPurlin);
 								tag_IxreTiaPurlin2.tag = new tag_IxreTiaPurlinJointed(cyRoofEdge3, cyRoofEdge4);
 								CyNcStruct.Lib3D.RayXYZ rayXYZ7 = new CyNcStruct.Lib3D.RayXYZ(true, vector4, vector5, tag_IxreTiaPurlin2);
 								this.ExtendAxisAtEdge(true, cyRoofEdge3, rayXYZ7);
@@ -799,14 +799,14 @@ namespace FenviVan.MelvaTix.IxreTia
 		{
 			double num = 0.001;
 			Torvolio.CyMath.Vector3 vector = null;
-			Torvolio.CyMath.Vector2 size = (currentRay.Tag as tag_IxreTiaPurlin).purlin.Size;
+			Torvolio.CyMath.Vector2 size = (currentRay.Tag as ab.PurlinInfo).purlin.Size;
 			foreach (CyNcStruct.Lib3D.RayXYZ ray in rays.Rays)
 			{
 				if (((object)currentRay).Equals(ray))
 				{
 					continue;
 				}
-				Torvolio.CyMath.Vector2 size2 = (ray.Tag as tag_IxreTiaPurlin).purlin.Size;
+				Torvolio.CyMath.Vector2 size2 = (ray.Tag as ab.PurlinInfo).purlin.Size;
 				if (ray.Org.z - size2.y > currentRay.Org.z - num)
 				{
 					continue;

@@ -11,6 +11,7 @@ using Torvolio.CyNcStruct.PartsList;
 using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.IxreTia;
+using Torvolio.CyCore;
 
 namespace FenviVan.MelvaTix.IxreTia
 {

@@ -425,13 +425,13 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                 {
                     targetBeam = o as TargetBeam;
                     if (targetBeam != null)
-                        beam = targetBeam.theBeam;
+                        beam = targetBeam.beam;
                 }
                 else if (o is TransparentBeam)
                 {
                     transparentBeam = o as TransparentBeam;
                     if (transparentBeam != null)
-                        beam = transparentBeam.theBeam;
+                        beam = transparentBeam.beam;
                 }
                 else
                     continue;
@@ -819,14 +819,14 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                     {
                         targetBeam = o as TargetBeam;
                         if (targetBeam != null)
-                            beam = targetBeam.theBeam;
+                            beam = targetBeam.beam;
                     }
                     else if (o is TransparentBeam)
                     {
                         transparenBeam = o as TransparentBeam;
                         if (transparenBeam != null)
                         {
-                            beam = transparenBeam.theBeam;
+                            beam = transparenBeam.beam;
                             // Transparent boxes are drawn at their true size with no padding. Note
                             // that epsilon stays 0 for every later object in this loop, so once a
                             // transparent beam is seen, beams and target beams after it are no
@@ -1149,7 +1149,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
             // loop puts each one back, so the list must be cleared only after the loop, or those
             // beams stay hidden.
             foreach (TransparentBeam b in itsTransparentBeams)
-                doc.ViewManInsert(b.theBeam, false);
+                doc.ViewManInsert(b.beam, false);
             itsTransparentBeams.Clear();
         }
 
@@ -1228,7 +1228,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
             theObjects.Add(tBeam);
             // Hides the real beam so only the see-through box drawn by this cursor is visible;
             // every call here must be matched by ClearTransparentBeams with the same document.
-            doc.ViewManRemove(tBeam.theBeam, false);
+            doc.ViewManRemove(tBeam.beam, false);
             // Kept apart from theObjects so that ClearTransparentBeams can still re-insert the
             // hidden beams after ClearObjects has emptied theObjects.
             itsTransparentBeams.Add(tBeam);

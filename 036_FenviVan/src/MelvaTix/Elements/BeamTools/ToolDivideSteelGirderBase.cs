@@ -18,6 +18,7 @@ using FenviVan.MelvaTix.Elements.Beams;
 using FenviVan.MelvaTix.Elements.Roof;
 
 using FenviVan.MelvaTix.Tools;
+using Torvolio.CyCore.Tools;
 
 
 namespace FenviVan.MelvaTix.Elements.BeamTools
@@ -204,7 +205,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				}
 				#endregion
 
-				return Tool.Result.success;
+				return Tool.Result.Done;
 			}
 			catch (Exception ex)
 			{
@@ -212,7 +213,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			}
 
 			// Only an exception yields error; every handled click returns success.
-			return Tool.Result.error;
+			return Tool.Result.Abort;
 		}
 	}
 }

@@ -343,15 +343,15 @@ namespace FenviVan.MelvaTix.Elements.Beams
 				// Offsets are half the section size, so for Width 0.2 and Height 0.4 each corner
 				// lies 0.1 sideways and 0.2 up or down from the centre; the X part is always zero
 				// because only the cross-section moves.
-				case (int)eSectPosture.SCHWERPUNKT:			return new Vector3(   0.0,    0.0,    0.0);
-				case (int)eSectPosture.OBEN_LINKS:			return new Vector3(   0.0, -wy2,  hz2);
-				case (int)eSectPosture.OBEN_RECHTS:  		return new Vector3(   0.0,  wy2,  hz2);
-				case (int)eSectPosture.UNTEN_LINKS:  		return new Vector3(   0.0,  wy2, -hz2);
-				case (int)eSectPosture.UNTEN_RECHTS: 		return new Vector3(   0.0, -wy2, -hz2);
-				case (int)eSectPosture.MITTE_OBEN:   		return new Vector3(   0.0,    0.0,  hz2);
-				case (int)eSectPosture.MITTE_RECHTS: 		return new Vector3(   0.0,  wy2,    0.0);
-				case (int)eSectPosture.MITTE_UNTEN:  		return new Vector3(   0.0,    0.0, -hz2);
-				case (int)eSectPosture.MITTE_LINKS:   	return new Vector3(   0.0, -wy2,    0.0);
+				case (int)eAxisPosture.eCenter:			return new Vector3(   0.0,    0.0,    0.0);
+				case (int)eAxisPosture.eTopLeft:			return new Vector3(   0.0, -wy2,  hz2);
+				case (int)eAxisPosture.eTopRight:  		return new Vector3(   0.0,  wy2,  hz2);
+				case (int)eAxisPosture.eBottomLeft:  		return new Vector3(   0.0,  wy2, -hz2);
+				case (int)eAxisPosture.eBottomRight: 		return new Vector3(   0.0, -wy2, -hz2);
+				case (int)eAxisPosture.eTopMiddle:   		return new Vector3(   0.0,    0.0,  hz2);
+				case (int)eAxisPosture.eRightMiddle: 		return new Vector3(   0.0,  wy2,    0.0);
+				case (int)eAxisPosture.eBottomMiddle:  		return new Vector3(   0.0,    0.0, -hz2);
+				case (int)eAxisPosture.eLeftMiddle:   	return new Vector3(   0.0, -wy2,    0.0);
 			}
 			// Any refPoint outside the listed postures yields the zero vector, the same result as
 			// the centre case, so callers cannot tell an unknown value from the centre.
@@ -384,33 +384,33 @@ namespace FenviVan.MelvaTix.Elements.Beams
 					// Start by testing the simple cases, since the computer need not to evaluate angles
 					// as in formulas between 2 vectors..	
 					if (Util.NearEqual(lCrossection.y, 0.0, fEps) && Util.NearEqual(lCrossection.z, 0.0, fEps)) 
-						refPoint = (int)eSectPosture.SCHWERPUNKT;
+						refPoint = (int)eAxisPosture.eCenter;
 
 					// The signs here are the reverse of those in GetCrosssectionCenterMovement, so
 					// the origin found is the negated offset of the named posture.
 					if (Util.NearEqual(lCrossection.y, -hy2, fEps) && Util.NearEqual(lCrossection.z, -hz2, fEps)) 
-						refPoint = (int)eSectPosture.OBEN_RECHTS;
+						refPoint = (int)eAxisPosture.eTopRight;
 				
 					if (Util.NearEqual(lCrossection.y, hy2, fEps) && Util.NearEqual(lCrossection.z, -hz2, fEps)) 
-						refPoint = (int)eSectPosture.OBEN_LINKS;
+						refPoint = (int)eAxisPosture.eTopLeft;
 
 					if (Util.NearEqual(lCrossection.y, hy2, fEps) && Util.NearEqual(lCrossection.z, hz2, fEps)) 
-						refPoint = (int)eSectPosture.UNTEN_RECHTS;
+						refPoint = (int)eAxisPosture.eBottomRight;
 
 					if (Util.NearEqual(lCrossection.y, -hy2, fEps) && Util.NearEqual(lCrossection.z, hz2, fEps)) 
-						refPoint = (int)eSectPosture.UNTEN_LINKS;
+						refPoint = (int)eAxisPosture.eBottomLeft;
 
 					if (Util.NearEqual(lCrossection.y, 0.0, fEps) && Util.NearEqual(lCrossection.z, -hz2, fEps)) 
-						refPoint = (int)eSectPosture.MITTE_OBEN;
+						refPoint = (int)eAxisPosture.eTopMiddle;
 				
 					if (Util.NearEqual(lCrossection.y, hy2, fEps) && Util.NearEqual(lCrossection.z, 0.0, fEps)) 
-						refPoint = (int)eSectPosture.MITTE_LINKS;
+						refPoint = (int)eAxisPosture.eLeftMiddle;
 
 					if (Util.NearEqual(lCrossection.y, 0.0, fEps) && Util.NearEqual(lCrossection.z, hz2, fEps)) 
-						refPoint = (int)eSectPosture.MITTE_UNTEN;
+						refPoint = (int)eAxisPosture.eBottomMiddle;
 
 					if (Util.NearEqual(lCrossection.y, -hy2, fEps) && Util.NearEqual(lCrossection.z, 0.0, fEps)) 
-						refPoint = (int)eSectPosture.MITTE_RECHTS;
+						refPoint = (int)eAxisPosture.eRightMiddle;
 
 					// The matrix is built from the measured origin even when no posture matched,
 					// but the return value still reports failure in that case.

@@ -17,6 +17,7 @@ using Torvolio.CaltaRa.Elements.Roof;
 
 using FenviVan.MelvaTix.Elements.Roof;
 using FenviVan.MelvaTix.Elements.Common;
+using Torvolio.CyGUI.Base;
 
 namespace FenviVan.MelvaTix.Elements.Beams
 {
@@ -146,9 +147,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch( nameCase )
             {
-                case TypeNameCase.eOne:
+                case TypeNameCase.Singular:
                     return ResourceHelper.GetString("strBeamPurlin");
-                case TypeNameCase.ePlural:
+                case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strBeamPurlins");
                 default:
                     return ResourceHelper.GetString("strBeamPurlin");
@@ -211,18 +212,18 @@ namespace FenviVan.MelvaTix.Elements.Beams
         #region IsMutableBy()
         public override bool IsMutableBy( Modifications modification )
         {
-            if (modification.AnyFlagsSet(Modifications.Delete))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Delete))
                 return true;
 
-            if (modification.AnyFlagsSet(Modifications.AssignProperties))    // S
+            if (FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties))    // S
                 return true;
 
             // PurlinAffectModifications is accepted as well, unlike the rafter, so the changes it
             // holds can reach Transform.
-            if (modification.AnyFlagsSet(NcConstants.PurlinAffectModifications))
+            if (FlagSet.AnyFlagsSet(modification, NcConstants.PurlinAffectModifications))
                 return true;
 
-            if (modification.AnyFlagsSet(Modifications.Scale | 
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Scale | 
                                          Modifications.Mirror | 
                                          Modifications.Rotate))    // M|D|R
                 return true;

@@ -294,16 +294,16 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             // Scaling, mirroring, rotation, deletion and selection are allowed; every other
             // change, such as a plain move, is rejected here.
-            if (modification.AnyFlagsSet(Modifications.Scale | 
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Scale | 
                                          Modifications.Mirror | 
                                          Modifications.Rotate))    // M|D|R
                 return true;
 
-            if (modification.AnyFlagsSet(Modifications.Delete))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Delete))
                 return true;  
 
 
-            if (modification.AnyFlagsSet(Modifications.AssignProperties)) // S
+            if (FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties)) // S
                 return true;
           
             return false;

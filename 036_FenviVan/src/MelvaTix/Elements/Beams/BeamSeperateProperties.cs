@@ -207,7 +207,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                         if (interSection != (Vector3)null)
                         {
                             double num2 = RayXYZ.GetLambdaPlumb(ray, interSection);
-                            arrayList1.Add(new CutPoint(interSection, sectionTwoLines, num2));
+                            arrayList1.Add(new cutPlaneInfo(interSection, sectionTwoLines, num2));
                         }
                     }
                 }
@@ -221,11 +221,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     for (int index1 = count; index1 < length; ++index1)
                     {
-                        for (int index2 = index1 - count; index2 >= 0 && (((CutPoint)arrayList1[index2]).lambda > ((CutPoint)arrayList1[index2 + count]).lambda); index2 -= count)
+                        for (int index2 = index1 - count; index2 >= 0 && (((cutPlaneInfo)arrayList1[index2]).lambda > ((cutPlaneInfo)arrayList1[index2 + count]).lambda); index2 -= count)
                         {
-                            CutPoint a1 = arrayList1[index2] as CutPoint;
-                            CutPoint b1 = arrayList1[index2 + count] as CutPoint;
-                            CutPoint temp = new CutPoint(a1);
+                            cutPlaneInfo a1 = arrayList1[index2] as cutPlaneInfo;
+                            cutPlaneInfo b1 = arrayList1[index2 + count] as cutPlaneInfo;
+                            cutPlaneInfo temp = new cutPlaneInfo(a1);
                             a1.copyFrom(b1);
                             b1.copyFrom(temp);
                         }
@@ -239,8 +239,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 int index = 0;
                 for (int count = 1; count < arrayList1.Count; ++count)
                 {
-                    CutPoint p1 = arrayList1[index] as CutPoint;
-                    CutPoint p2 = arrayList1[count] as CutPoint;
+                    cutPlaneInfo p1 = arrayList1[index] as cutPlaneInfo;
+                    cutPlaneInfo p2 = arrayList1[count] as cutPlaneInfo;
                     if (p2.lambda > p1.lambda - 0.0001)
                     {
                         arrayList2.Add(p2);
@@ -251,20 +251,20 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // Adds a start point at lambda 0 unless the first cut already lies at the beam
                 // origin, so the first span starts at the beam start. For example, cuts at 1.2 and
                 // 3.0 on a 5.0 long axis give spans 0 to 1.2, 1.2 to 3.0 and 3.0 to 5.0.
-                if (((CutPoint)arrayList2[0]).lambda > num1)
-                    arrayList1.Add(new CutPoint(ray.Org, (RayXYZ)null, 0.0));
-                foreach (CutPoint point in arrayList2)
+                if (((cutPlaneInfo)arrayList2[0]).lambda > num1)
+                    arrayList1.Add(new cutPlaneInfo(ray.Org, (RayXYZ)null, 0.0));
+                foreach (cutPlaneInfo point in arrayList2)
                     arrayList1.Add(point);
                 int index3 = arrayList1.Count - 1;
                 // Adds the end point at lambda equal to the axis length unless the last cut
                 // already lies at the end, within num1.
-                if (((CutPoint)arrayList1[index3]).lambda < ray.Dir.Length - num1)
-                    arrayList1.Add(new CutPoint(ray.End, (RayXYZ)null, ray.Dir.Length));
+                if (((cutPlaneInfo)arrayList1[index3]).lambda < ray.Dir.Length - num1)
+                    arrayList1.Add(new cutPlaneInfo(ray.End, (RayXYZ)null, ray.Dir.Length));
                 ArrayList arrayList3 = new ArrayList();
                 // N sorted points give N-1 spans. Each span becomes a candidate piece for
                 // CreateSeperatedBough.
                 for (int index1 = 0; index1 < arrayList1.Count - 1; ++index1)
-                    arrayList3.Add(new CutSpan(arrayList1[index1] as CutPoint, arrayList1[index1 + 1] as CutPoint));
+                    arrayList3.Add(new CutSpan(arrayList1[index1] as cutPlaneInfo, arrayList1[index1 + 1] as cutPlaneInfo));
                 foreach (CutSpan b1 in arrayList3)
                 {
                     NcNode Bough = this.CreateSeperatedBough(ray, b1);

@@ -14,6 +14,7 @@ using FenviVan.MelvaTix.Elements.BeamTools;
 using FenviVan.MelvaTix.Elements.Beams;
 
 using CENT = Torvolio.CyMath.Util;
+using Torvolio.CyNcStruct.Lib3D;
 
 namespace FenviVan.MelvaTix.Elements.Common
 {

@@ -877,7 +877,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
       try
       {
         if (this.visualizationObject != null)
-          DisposeVisualizationObject();
+          DisposeVisualizationObject(false);
 
         this.solids.Clear();
 

@@ -215,8 +215,8 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 
             if (propsRef.Automatic)
             {
-                vctrl.AddMeasure(p1, -n1);
-                vctrl.AddMeasure(p2, -n1);
+                vctrl.AddMeasure(p1, -n1, null);
+                vctrl.AddMeasure(p2, -n1, null);
             }
 
             // Nicht-automatische Berechnung: Soll-Werte der effektiven Zonen werden eingegeben.
@@ -224,8 +224,8 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
             {
                 // In manual mode the full edge measures sit further out, leaving room for the
                 // entered target widths drawn inside them at the normal offset.
-                vctrl.AddMeasure(p1, -(1.5 * n1));
-                vctrl.AddMeasure(p2, -(1.5 * n1));
+                vctrl.AddMeasure(p1, -(1.5 * n1), null);
+                vctrl.AddMeasure(p2, -(1.5 * n1), null);
 
                 if (dr1 > 0.0001)
                 {
@@ -244,7 +244,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                         p3 = (ePt - sPt) / tmLine2.Length;
                         p1.p1 = mp - p3 * (0.5 * winditem.Width_0);
                         p1.p2 = mp + p3 * (0.5 * winditem.Width_0);
-                        vctrl.AddMeasure(p1, -n1);
+                        vctrl.AddMeasure(p1, -n1, null);
                     }
                     else
                     {
@@ -254,7 +254,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                         double dx = dr1 - winditem.Width_0;
                         p1.p1 = p1.p1 + p3 * (0.5 * dx);
                         p1.p2 = p1.p2 - p3 * (0.5 * dx);
-                        vctrl.AddMeasure(p1, -n1);
+                        vctrl.AddMeasure(p1, -n1, null);
                     }
                 }
 
@@ -264,7 +264,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                     double dx = dr0 - winditem.Width_90;
                     p2.p1 = p2.p1 + p4 * (0.5 * dx);
                     p2.p2 = p2.p2 - p4 * (0.5 * dx);
-                    vctrl.AddMeasure(p2, -n1);
+                    vctrl.AddMeasure(p2, -n1, null);
                 }
             }
 

@@ -684,7 +684,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 // View managers are disabled while the roof changes, and they are re-enabled in
                 // finally only if this call disabled them.
-                reenable = Document.DisableAllViewMans();
+                reenable = Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                 var baseSection = parentSection as IxreTia.Section;
                 if (baseSection == null)
                 {

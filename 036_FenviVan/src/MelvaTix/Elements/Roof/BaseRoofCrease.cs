@@ -144,7 +144,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		}
 		#endregion // AID
 
-        private Matrix34 GetPurlinMatrix(RayXYZ ray, ab.j purlinInfo)
+        private Matrix34 GetPurlinMatrix(RayXYZ ray, ab.PurlinInfo purlinInfo)
         {
             var matrix = new Matrix34(purlinInfo.matrix);
             var axis = matrix.MultNormalNotNormalize(new Vector3(1, 0, 0));
@@ -165,7 +165,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             return matrix;
         }
 
-        private bool FitManualPurlin(FenviVan.MelvaTix.Elements.Beams.BeamPurlin purlin, Matrix34 matrix, ab.j purlinInfo)
+        private bool FitManualPurlin(FenviVan.MelvaTix.Elements.Beams.BeamPurlin purlin, Matrix34 matrix, ab.PurlinInfo purlinInfo)
         {
             try
             {
@@ -195,7 +195,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             FenviVan.MelvaTix.Elements.Beams.BeamPurlin
                 element = null;
             var ray = (RayXYZ)rays.Rays[index];
-            var purlinInfo = (ab.j)ray.Tag;
+            var purlinInfo = (ab.PurlinInfo)ray.Tag;
             var matrix = GetPurlinMatrix(ray, purlinInfo);
             AECMaterial material = null;
             AECRoofElement roof = base.FindParent(typeof(AECRoofElement)) as AECRoofElement;
@@ -346,7 +346,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 RayXYZArray rays = new RayXYZArray();
                 foreach (RayXYZ ray in this.purlinRays.Rays)
                 {
-                    var info = ray.Tag as ab.j;
+                    var info = ray.Tag as ab.PurlinInfo;
                     if (info.typ == type && info.IsInsideSurface && info.item == index)
                     {
                         rays.Add(ray);
@@ -396,7 +396,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 var handled = new BaseObjectCollList();
                 for (var i = 0; i < rays.Count; i++)
                 {
-                    var info = rays.Item(i).Tag as ab.j;
+                    var info = rays.Item(i).Tag as ab.PurlinInfo;
 
                     // A manual or rotated beam at this position is kept and tagged again instead
                     // of being rebuilt from the ray.
@@ -416,7 +416,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             // place.
                             if (!existing.IsManuel(FenviVan.MelvaTix.Elements.Common.ComponentManuelFlags.rotated))
                             {
-                                var firstInfo = rays.Item(0).Tag as ab.j;
+                                var firstInfo = rays.Item(0).Tag as ab.PurlinInfo;
                                 this.FitManualPurlin(existing, GetPurlinMatrix(rays.Item(0), firstInfo), firstInfo);
                             }
                             else existing.ConstructSolidGeometry();
@@ -449,7 +449,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             {
                                 // Here rays.Item(0) needs at least one ray; an empty row throws
                                 // and is caught by the outer handler.
-                                var firstInfo = rays.Item(0).Tag as ab.j;
+                                var firstInfo = rays.Item(0).Tag as ab.PurlinInfo;
                                 bool done = false;
 
                                 if (remaining.IsManuel(FenviVan.MelvaTix.Elements.Common.ComponentManuelFlags.rotated))
@@ -926,7 +926,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
             }            
         }
-        internal FenviVan.MelvaTix.Elements.Beams.BaseNcBeamProperties GetTrimmerProperties(ab.k trimmer)
+        internal FenviVan.MelvaTix.Elements.Beams.BaseNcBeamProperties GetTrimmerProperties(ab.TrimmerInfo trimmer)
         {
             return FenviVan.MelvaTix.Elements.Beams.BeamTrimmerJoint.ark(trimmer.ParentAECElement, trimmer.location);
         }

@@ -168,7 +168,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             try
             {
                 BaseObjectCollList list;
-                if (surfaceFlags.AnyFlagsSet(RoofStyleBaseProperties.RoofSurfaceFlags.NoDormer))
+                if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.NoDormer))
                 {
                     list = FindChildren(typeof(BaseRoofSurface), true, typeof(BaseDormer));
                 }
@@ -178,7 +178,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 Poly3List surfaces = new Poly3List();
                 Matrix34 hMatrix = null;
-                if (surfaceFlags.AnyFlagsSet(RoofStyleBaseProperties.RoofSurfaceFlags.GlobalCoordinates))
+                if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.GlobalCoordinates))
                 {
                     // WithLevel shifts every returned surface up by the roof level, e.g. a level
                     // of 2.8 raises a point at z 1.0 to z 3.8.
@@ -2162,15 +2162,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             // Translate, rotate, mirror and transform are allowed; all other modifications are
             // refused.
-            if (modification.AnyFlagsSet(Modifications.Move))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Move))
             {
                 return true;
             }
-            if (modification.AnyFlagsSet(Modifications.Rotate | Modifications.Mirror))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Rotate | Modifications.Mirror))
             {
                 return true;
             }
-            if (modification.AnyFlagsSet(Modifications.Transform))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Transform))
             {
                 return true;
             }

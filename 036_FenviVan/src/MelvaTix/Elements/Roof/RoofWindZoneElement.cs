@@ -592,7 +592,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         if (creaseBough == null)
           return;
 
-        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement));
+        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement), true);
         if (childElementsList != null && childElementsList.Count > 0)
         {
           var neighbourElem = childElementsList[0] as RoofWindZoneElement;
@@ -655,7 +655,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         if (creaseBough == null)
           return 0.0;
 
-        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement));
+        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement), true);
         if (childElementsList != null && childElementsList.Count > 0)
         {
           var neighbourElem = childElementsList[0] as RoofWindZoneElement;
@@ -701,13 +701,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         // The crease list is only searched when the caller did not pass one in.
         if (collList == null)
-          collList = shape.FindChildren(typeof(BaseRoofCrease));
+          collList = shape.FindChildren(typeof(BaseRoofCrease), true);
 
         var creaseBough = collList[creaseGuid] as BaseRoofCrease;
         if (creaseBough == null)
           return null;
 
-        var children = creaseBough.FindChildren(typeof(RoofWindZoneElement));
+        var children = creaseBough.FindChildren(typeof(RoofWindZoneElement), true);
         var edgeOrg = ray.Org;
         var edgeEnd = ray.End;
 
@@ -753,7 +753,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         if (sectionBough == null)
           return;
 
-        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement));
+        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement), true);
         if (childElementsList != null && childElementsList.Count > 0)
         {
           var neighbourElem = childElementsList[0] as RoofWindZoneElement;
@@ -836,7 +836,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         if (sectionBough == null)
           return 0.0;
 
-        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement));
+        var childElementsList = creaseBough.FindChildren(typeof(RoofWindZoneElement), true);
         if (childElementsList != null && childElementsList.Count > 0)
         {
           var neighbourElem = childElementsList[0] as RoofWindZoneElement;
@@ -1783,7 +1783,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
       try
       {
         if (visualizationObject != null)
-          DisposeVisualizationObject();
+          DisposeVisualizationObject(false);
 
         solids.Clear();
 

@@ -230,7 +230,7 @@ namespace Torvolio.PlugIns.PowerPlan
                         wallInfo.Index = tmpIndex + 1;
                         foreach (Guid otherItemGuid in wallInfo.OtherSymbols)
                         {
-                            PowerSymbol psym = Foil?.BaseObjectList.GetByKey(otherItemGuid) as PowerSymbol;
+                            PowerSymbol psym = Foil?.BaseObjectList[otherItemGuid] as PowerSymbol;
                             if (psym != null)
                             {
                                 if (psym.wallInfo.Index > tmpIndex)
@@ -307,7 +307,7 @@ namespace Torvolio.PlugIns.PowerPlan
                     // so that all lists in the group stay mutually complete.
                     foreach (Guid otherItemGuid in wallInfo.OtherSymbols)
                     {
-                        PowerSymbol psym = Foil?.BaseObjectList.GetByKey(otherItemGuid) as PowerSymbol;
+                        PowerSymbol psym = Foil?.BaseObjectList[otherItemGuid] as PowerSymbol;
                         if (psym != null && psym != this && !psym.wallInfo.OtherSymbols.Contains(otherSymbol.ObjectGuid))
                         {
                             psym.wallInfo.OtherSymbols.Add(otherSymbol.ObjectGuid);
@@ -858,12 +858,12 @@ namespace Torvolio.PlugIns.PowerPlan
             if (!powerProps.PlaceSettings.HasFlag(PowerItemPlaceSettings.NoObject3D))
             {
                 // translation and scale info
-                Vector3 trans;
-                Vector3 scale;
-                Vector3 shear, angle;
+                Vector3 trans = new Vector3();
+                Vector3 scale = new Vector3();
+                Vector3 shear = new Vector3(), angle = new Vector3();
                 // The placement is split into translation, scale and rotation. Only the
                 // translation and the z rotation are used below.
-                transformation.Matrix.Decompose(out scale, out trans, out angle, out shear);
+                Matrix4.Decompose(transformation.Matrix, scale, trans, angle, shear);
 
                 V2DBoundingBox bounds = V2DObjects.GetBoundingBox();
                 

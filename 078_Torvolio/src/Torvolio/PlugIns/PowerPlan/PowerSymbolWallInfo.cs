@@ -1,5 +1,5 @@
 using System;
-using System.Collections.Generic;
+using Torvolio.CyCore.Collections;
 using Torvolio.CyMath.Geo2D;
 
 namespace Torvolio.PlugIns.PowerPlan
@@ -19,7 +19,7 @@ namespace Torvolio.PlugIns.PowerPlan
         public double Distance;
         public double OffsetAsWallGroup;
         public double PositionZ;
-        public List<Guid> OtherSymbols = new List<Guid>();
+        public GuidCollList OtherSymbols = new GuidCollList();
 
         public PowerSymbolWallInfo(Line2 seg, double positionZ)
         {
@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.PowerPlan
             Distance = source.Distance;
             OffsetAsWallGroup = source.OffsetAsWallGroup;
             PositionZ = source.PositionZ;
-            OtherSymbols.AddRange(source.OtherSymbols);
+            OtherSymbols = new GuidCollList(source.OtherSymbols);
         }
 
         /// <summary>

@@ -939,7 +939,7 @@ namespace Torvolio.PlugIns.PowerPlan
          }
 
          CyConfigOption cyConfigOption = config.Options[key2];
-         if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.ValueList)
+         if (cyConfigOption != null && cyConfigOption.ValueType == CyConfigValueType.SystemInt32)
          {
             // The option value is cast directly to int, so it must be boxed as an int.
             num = (int)cyConfigOption.Value;

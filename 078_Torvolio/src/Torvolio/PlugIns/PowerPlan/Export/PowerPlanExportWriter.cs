@@ -21,7 +21,7 @@ namespace Torvolio.PlugIns.PowerPlan.Export
 
         public override ExportError Write(ExportMode exportMode)
         {
-            BEnvironment env = AECManager.GetEnvironment(Application.ActiveDocument);
+            BEnvironment env = AECManager.GetEnvironment(CyCore.Application.ActiveDocument);
             if (env == null)
                 return ExportError.NoData;
 

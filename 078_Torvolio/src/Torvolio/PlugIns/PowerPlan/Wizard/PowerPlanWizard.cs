@@ -893,10 +893,10 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             roomPreview.ZoomAll();
             roomPreview.Refresh();
             BaseObjectCollList symbolList           = new BaseObjectCollList(roomInfo.Symbols.ToArray());
-            roomPreview.Insert(symbolList);
+            roomPreview.Document.Insert(symbolList, null, Document.UndoMode.None);
             foreach (IBaseObject item in symbolList)
             {
-                item.Document                       = roomPreview.Document;
+                ((BaseObject)item).Document         = roomPreview.Document;
             }
             roomPreview.ZoomAll();
             if (roomChanged)
@@ -972,7 +972,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                 zone.Poly.DrawingPriority               = 120;
                 installationPoints.Add(zone);
             }
-            V2DObjectCollList polys                     = new V2DObjectCollList();
+            V2DObjectList polys                         = new V2DObjectList();
             foreach (PowerZone zone in installationPoints)
             {
                 polys.Add(zone.Poly);
@@ -1075,8 +1075,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                     foreach (WallSide wallSide in seg.WallSide.Owner.WallSides)
                     {
                         WallSide inner    = null;
-                        if ((seg.WallSide.Location == WallFaceLocation.Outer && wallSide.Location == WallFaceLocation.Inner) 
-                            || (seg.WallSide.Location == WallFaceLocation.Inner && wallSide.Location == WallFaceLocation.Outer))
+                        if ((seg.WallSide.Location == WallFaceLocation.Right && wallSide.Location == WallFaceLocation.Left) 
+                            || (seg.WallSide.Location == WallFaceLocation.Left && wallSide.Location == WallFaceLocation.Right))
                         {
                             inner = wallSide;
                         }
@@ -1761,7 +1761,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                         powerSymbol.Move(new Vector3(target), false);
                         powerSymbol.DrawingPriority = 400;
                         powerSymbol.IsPlaced = true;
-                        this.roomPreview.Add(powerSymbol, false);
+                        this.roomPreview.Insert(powerSymbol);
                     }
                 }
             }

@@ -1,0 +1,168 @@
+using System;
+using System.ComponentModel;
+using System.Drawing;
+using System.Resources;
+using System.Windows.Forms;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.PathConstruction;
+using Torvolio.CaltaRa.Elements.Profile;
+using Torvolio.CaltaRa.Elements.Terrain;
+using Torvolio.CaltaRa.Materials;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Sketches;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo.IO;
+namespace Torvolio.PlugIns.Terrain
+{
+	partial class TerrainBorderPropertiesPage
+	{
+		/// <summary>
+		/// Creates the page's controls: the tab pages in their tab controls, every other control in
+		/// one flow panel (texts and size from the page's resources), and wires their events.
+		/// </summary>
+		private void InitializeComponent()
+		{
+			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(TerrainBorderPropertiesPage));
+			this.d = new NumericEditor();
+			this.f = new NumericEditor();
+			this.g = new GroupBox();
+			this.h = new Label();
+			this.i = new Label();
+			this.j = new GroupBox();
+			this.k = new Label();
+			this.l = new Button();
+			this.m = new Button();
+			this.n = new Button();
+			this.o = new Button();
+			this.p = new Button();
+			this.q = new Button();
+			this.r = new SketchProfile();
+			this.s = new Label();
+			this.t = new CatalogFileSelector();
+			this.u = new Label();
+			this.v = new ComboBox();
+			this.w = new Label();
+			this.aa = new Label();
+			this.ab = new AECMaterialSelector();
+			this.ac = new TextureTransformSelector();
+			this.ad = new NumericEditor();
+			this.ae = new Label();
+			this.af = new CheckBox();
+			this.ag = new Panel();
+			System.Windows.Forms.FlowLayoutPanel flowPanel = new System.Windows.Forms.FlowLayoutPanel();
+			this.SuspendLayout();
+			this.d.Name = "d";
+			this.f.Name = "f";
+			this.g.Name = "g";
+			resources.ApplyResources(this.g, "g");
+			this.h.Name = "h";
+			resources.ApplyResources(this.h, "h");
+			this.h.AutoSize = true;
+			this.i.Name = "i";
+			resources.ApplyResources(this.i, "i");
+			this.i.AutoSize = true;
+			this.j.Name = "j";
+			resources.ApplyResources(this.j, "j");
+			this.k.Name = "k";
+			resources.ApplyResources(this.k, "k");
+			this.k.AutoSize = true;
+			this.l.Name = "l";
+			resources.ApplyResources(this.l, "l");
+			this.m.Name = "m";
+			resources.ApplyResources(this.m, "m");
+			this.n.Name = "n";
+			resources.ApplyResources(this.n, "n");
+			this.o.Name = "o";
+			resources.ApplyResources(this.o, "o");
+			this.p.Name = "p";
+			resources.ApplyResources(this.p, "p");
+			this.q.Name = "q";
+			resources.ApplyResources(this.q, "q");
+			this.r.Name = "r";
+			this.s.Name = "s";
+			resources.ApplyResources(this.s, "s");
+			this.s.AutoSize = true;
+			this.t.Name = "t";
+			this.u.Name = "u";
+			resources.ApplyResources(this.u, "u");
+			this.u.AutoSize = true;
+			this.v.Name = "v";
+			this.w.Name = "w";
+			resources.ApplyResources(this.w, "w");
+			this.w.AutoSize = true;
+			this.aa.Name = "aa";
+			resources.ApplyResources(this.aa, "aa");
+			this.aa.AutoSize = true;
+			this.ab.Name = "ab";
+			this.ac.Name = "ac";
+			this.ad.Name = "ad";
+			this.ae.Name = "ae";
+			resources.ApplyResources(this.ae, "ae");
+			this.ae.AutoSize = true;
+			this.af.Name = "af";
+			resources.ApplyResources(this.af, "af");
+			this.af.AutoSize = true;
+			this.ag.Name = "ag";
+			this.v.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
+			this.v.Items.AddRange(new object[] { "Rectangle", "Circle", "Profile", "3D object" });
+			flowPanel.Dock = System.Windows.Forms.DockStyle.Fill;
+			flowPanel.AutoScroll = true;
+			flowPanel.Controls.Add(this.d);
+			flowPanel.Controls.Add(this.f);
+			flowPanel.Controls.Add(this.g);
+			flowPanel.Controls.Add(this.h);
+			flowPanel.Controls.Add(this.i);
+			flowPanel.Controls.Add(this.j);
+			flowPanel.Controls.Add(this.k);
+			flowPanel.Controls.Add(this.l);
+			flowPanel.Controls.Add(this.m);
+			flowPanel.Controls.Add(this.n);
+			flowPanel.Controls.Add(this.o);
+			flowPanel.Controls.Add(this.p);
+			flowPanel.Controls.Add(this.q);
+			flowPanel.Controls.Add(this.r);
+			flowPanel.Controls.Add(this.s);
+			flowPanel.Controls.Add(this.t);
+			flowPanel.Controls.Add(this.u);
+			flowPanel.Controls.Add(this.v);
+			flowPanel.Controls.Add(this.w);
+			flowPanel.Controls.Add(this.aa);
+			flowPanel.Controls.Add(this.ab);
+			flowPanel.Controls.Add(this.ac);
+			flowPanel.Controls.Add(this.ad);
+			flowPanel.Controls.Add(this.ae);
+			flowPanel.Controls.Add(this.af);
+			flowPanel.Controls.Add(this.ag);
+			this.Controls.Add(flowPanel);
+			resources.ApplyResources(this, "$this");
+			this.WireEvents();
+			this.ResumeLayout(false);
+		}
+
+		/// <summary>
+		/// Hands the controls' changes to the page's handlers (a value change to OnDialogPageChanged).
+		/// </summary>
+		private void WireEvents()
+		{
+			this.l.Click += this.am;
+			this.m.Click += this.an;
+			this.n.Click += this.ao;
+			this.o.Click += this.ap;
+			this.p.Click += this.aq;
+			this.q.Click += this.ar;
+			this.t.FileChanged += this.al;
+			this.d.ValueChanged += this.at;
+			this.f.ValueChanged += this.at;
+			this.v.SelectedIndexChanged += this.au;
+			this.ab.MaterialChanged += this.OnDialogPageChanged;
+			this.ac.TextureTransformed += this.OnDialogPageChanged;
+			this.ad.ValueChanged += this.OnDialogPageChanged;
+			this.af.CheckedChanged += this.OnDialogPageChanged;
+		}
+	}
+}
