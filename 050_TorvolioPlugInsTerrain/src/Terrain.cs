@@ -179,7 +179,7 @@ namespace Torvolio.Plugins.Terrain
 			//
 			ToolsData formingTools = new ToolsData(ResourceHelper.GetGuid("TerrainForm"));
 			formingTools.ToolName = ResourceHelper.GetString("TerrainForm");
-			// TYPE_0 group: it only holds sub-tools and has no click handler of its own. The
+			// Menu group: it only holds sub-tools and has no click handler of its own. The
 			// forming tools are attached to it below.
 			formingTools.ToolType = ToolsData.TypeOfTool.Menu;
 			formingTools.ToolImageIndex = this.img_idxFormHill;
@@ -321,7 +321,7 @@ namespace Torvolio.Plugins.Terrain
 			//
 			ToolsData elementsTools = new ToolsData(ResourceHelper.GetGuid("TerrainElements"));
 			elementsTools.ToolName = ResourceHelper.GetString("TerrainElements");
-			// A second TYPE_0 group for garden elements. It has a tooltip, which the forming group
+			// A second Menu group for garden elements. It has a tooltip, which the forming group
 			// does not set.
 			elementsTools.ToolType = ToolsData.TypeOfTool.Menu;
 			elementsTools.ToolImageIndex = this.img_idxElementsBed;
@@ -546,7 +546,7 @@ namespace Torvolio.Plugins.Terrain
 			fenceToolsHorizontalPolygon.ToolClickHandler += OnTerrainFenceHorizontalPolygon;
 			fenceTools.SubOrHowTools.Add(fenceToolsHorizontalPolygon);
 						
-			// The icon and name are the "plane" ones, but the click handler builds a HORIZONTAL
+			// The icon and name are the "plane" ones, but the click handler builds a Horizontal
 			// fence and then pushes a plane chooser on top of it.
 			ToolsData fenceToolsBaseToPlanePolygon = new ToolsData(ResourceHelper.GetGuid("FencePolyPlane"));
 			fenceToolsBaseToPlanePolygon.ToolType = ToolsData.TypeOfTool.TYPE_2;
@@ -605,7 +605,7 @@ namespace Torvolio.Plugins.Terrain
 			//
 			ToolsData northArrowTools = new ToolsData(ResourceHelper.GetGuid("NorthArrow"));
 			northArrowTools.ToolName = Strings.strNorthArrow;
-			// TYPE_1 in the category with RibbonToolType TYPE_2 on the ribbon. This is a
+			// ButtonWithoutState in the category with RibbonToolType TYPE_2 on the ribbon. This is a
 			// single-action button that has a click handler and no sub-tools.
 			northArrowTools.ToolType = ToolsData.TypeOfTool.ButtonWithoutState;
 			northArrowTools.ToolImageIndex = this.img_idxNorthArrow;
@@ -686,7 +686,7 @@ namespace Torvolio.Plugins.Terrain
 		{
 			// Every drawing handler follows the same pattern. It builds the tool on the view's
 			// document and active foil, with a resource caption, a null fourth argument and
-			// HIGHLIGHT mode, and then pushes it onto the document's tool stack. The true flag is
+			// Exclusive mode, and then pushes it onto the document's tool stack. The true flag is
 			// passed the same way everywhere.
 			Tool tool =
 				new TerrainElementBedToolPolygon(view.Document,
@@ -971,8 +971,8 @@ namespace Torvolio.Plugins.Terrain
 											false,
 											true,
 											PathPlaneType.FollowTerrain);
-			// The "follow terrain" button builds a PLANE fence, and the "follow terrain planar"
-			// button below builds a TERRAIN fence.
+			// The "follow terrain" button builds a FollowTerrain fence, and the "follow terrain planar"
+			// button below builds a FollowTerrainTopPlanar fence.
 			view.Document.ToolStack.Push(fenceTool, true);
 		}
 
@@ -1264,7 +1264,7 @@ namespace Torvolio.Plugins.Terrain
 				//
 				var terrainElementWaterProperties = sender as TerrainElementWaterProperties;
 
-				// One property type serves both element kinds. WATER gets the pond page, and every
+				// One property type serves both element kinds. Lake gets the pond page, and every
 				// other Style gets the river page bound to the same object.
 				if (terrainElementWaterProperties.Style == TerrainElementWater.Style.Lake)
 				{

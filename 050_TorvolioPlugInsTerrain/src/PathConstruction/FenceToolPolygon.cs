@@ -476,8 +476,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           m_projectedPoly.MoveEdgesParallel(actualOffset);
 
 
-          // For Location paths, the handrail height is added to the pole size and the filling
-          // frame is set to void. A pole of 1.0 with a handrail of 0.1 becomes 1.1.
+          // For FollowTerrainTopPlanar paths, the handrail height is added to the pole size and the filling
+          // frame gets the default layout. A pole of 1.0 with a handrail of 0.1 becomes 1.1.
           if (_PathPlaneType == PathPlaneType.FollowTerrainTopPlanar)
           {
             if (props.WithHandrail == true)

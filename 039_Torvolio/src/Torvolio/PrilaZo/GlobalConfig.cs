@@ -669,6 +669,9 @@ namespace Torvolio.PrilaZo
 
             // Catalog
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            // the catalog's objects are its meshes and scenes (.cyg), found under these types too
+            IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.Scene].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
             // Projects, patterns and report templates are registered without a display name and as

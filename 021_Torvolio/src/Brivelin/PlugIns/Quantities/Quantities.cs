@@ -4,22 +4,22 @@ using System.Windows.Forms;
 
 using Infragistics.Win.UltraWinTree;
 
-using Brivelin.CyPlugIn;
-using Brivelin.CyCore;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Licensing;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Model;
-using Brivelin.CyAEC.Collections;
+using Torvolio.CyPlugIn;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Licensing;
+using Torvolio.CyGUI.Base;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CaltaRa.Collections;
 
-using Brivelin.PrilaZo.Win32;
+using Torvolio.PrilaZo.Win32;
 
-using Brivelin.PlugIns.Quantities.Export;
+using Torvolio.PlugIns.Quantities.Export;
 
 
-namespace Brivelin.PlugIns.Quantities
+namespace Torvolio.PlugIns.Quantities
 {
 	// Interface class of the plugin
 	//------------------------------

@@ -12,7 +12,6 @@ using Torvolio.CyVisu;
 using Torvolio.CyVisu.Collections;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyCore.Hatchures;
-using Torvolio.CyVisu.Public.ViewMaps;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyGUI.Base;

@@ -4,8 +4,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Actions;
-using Torvolio.CyGUI.Editors.PropertyWindow;
 
 namespace Torvolio.PlugIns.Quantities
 {

@@ -1,7 +1,5 @@
 using Torvolio.CyCore;
-using Torvolio.CyCore.Data;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.UI;
 
 namespace Torvolio.PlugIns.Quantities
 {

@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using System.Text;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Geom;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CaltaRa;

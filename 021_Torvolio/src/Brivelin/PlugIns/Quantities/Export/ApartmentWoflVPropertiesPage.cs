@@ -8,22 +8,22 @@ using Infragistics.Win.UltraWinGrid;
 using Infragistics.Win.UltraWinDataSource;
 using Infragistics.Win.UltraWinEditors;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geometry3D;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Quantities;
-using Brivelin.CyCore.UndoRedo;
-using Brivelin.CyCore.Visualization;
-using Brivelin.CyCore.Property;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Imaging;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geometry3D;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Quantities;
+using Torvolio.CyCore.UndoRedo;
+using Torvolio.CyCore.Visualization;
+using Torvolio.CyCore.Property;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Imaging;
 
 #endregion
 
-namespace Brivelin.PlugIns.Quantities.Export
+namespace Torvolio.PlugIns.Quantities.Export
 {
 	/// <summary>
 	/// Property page that shows and edits the IsEnclosed flag of an ApartmentWoFlVProperties object

@@ -11,7 +11,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Export;
 using Torvolio.CyCore.Quantities;
-using Torvolio.CyGUI.Forms;
 using Torvolio.PrilaZo.Configuration;
 
 namespace Torvolio.PlugIns.Quantities.Export

@@ -4,8 +4,6 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Geometry;
-using Torvolio.CyCore.Data;
 using Torvolio.CyCore.Quantities;
 using Torvolio.PrilaZo.Configuration;
 

@@ -8,8 +8,6 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
 
 using Torvolio.CyCore;
-using Torvolio.CyCore.Geometry;
-using Torvolio.CyCore.Data;
 using Torvolio.CyCore.Quantities;
 
 namespace Torvolio.PlugIns.Quantities.Export
