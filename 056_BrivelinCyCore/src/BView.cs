@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Runtime.Serialization;
+using Torvolio.CyGUI.Base;
 
 namespace Torvolio.CyCore
 {
@@ -12,8 +13,18 @@ namespace Torvolio.CyCore
 	public class BView : BFoil
 	{
 		[NonSerialized]
-		private IView view;
+		protected IView view;
 		private string viewName;
+
+		/// <summary>
+		/// What the foil saves of its view, so that a subclass can open the view again after loading
+		/// (IMDIParent.RecreateView): the view's id, its view manager, its active foil and its window
+		/// placement (taken from the view when the foil is saved).
+		/// </summary>
+		protected Guid viewGuid;
+		protected Guid viewManGuid;
+		protected Guid activeFoilGuid;
+		protected CyFormProps formProps;
 
 		public BView(IView view, Document doc, string name, WorkingPlane workingPlane)
 			: base(doc, name, workingPlane, false)
@@ -33,6 +44,17 @@ namespace Torvolio.CyCore
 			: base(info, context)
 		{
 			this.viewName = info.GetString("ViewName");
+			// Files written before the foil saved its view hold none of these entries.
+			foreach (SerializationEntry entry in info)
+			{
+				switch (entry.Name)
+				{
+					case "ViewGuid": this.viewGuid = (Guid)entry.Value; break;
+					case "ViewManGuid": this.viewManGuid = (Guid)entry.Value; break;
+					case "ActiveFoilGuid": this.activeFoilGuid = (Guid)entry.Value; break;
+					case "FormProps": this.formProps = entry.Value as CyFormProps; break;
+				}
+			}
 		}
 
 		/// <summary>
@@ -70,6 +92,29 @@ namespace Torvolio.CyCore
 		{
 			base.GetObjectData(info, context);
 			info.AddValue("ViewName", this.viewName);
+			if (this.view != null)
+			{
+				this.viewGuid = this.view.ViewGuid;
+				if (this.view.FormProps != null)
+				{
+					this.formProps = this.view.FormProps.FormProps;
+				}
+				if (this.view.ViewMap != null)
+				{
+					if (this.view.ViewMap.ViewMan != null)
+					{
+						this.viewManGuid = this.view.ViewMap.ViewMan.ViewManGuid;
+					}
+					if (this.view.ViewMap.ActiveFoil != null)
+					{
+						this.activeFoilGuid = this.view.ViewMap.ActiveFoil.ObjectGuid;
+					}
+				}
+			}
+			info.AddValue("ViewGuid", this.viewGuid);
+			info.AddValue("ViewManGuid", this.viewManGuid);
+			info.AddValue("ActiveFoilGuid", this.activeFoilGuid);
+			info.AddValue("FormProps", this.formProps, typeof(CyFormProps));
 		}
 	}
 }

@@ -241,6 +241,16 @@ namespace Torvolio.CyCore
 				}
 			}
 
+		/// <summary>
+		/// True for a document held inside another object (not a drawing of its own); its owner
+		/// sets it. Such documents get no document-level helpers like the quantities visualizer.
+		/// </summary>
+		public bool IsEmbedded
+			{
+			get;
+			set;
+			}
+
 		public ViewCollList Views
 			{
 			get

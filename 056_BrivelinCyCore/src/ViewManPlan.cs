@@ -16,6 +16,7 @@ namespace Torvolio.CyCore
   public class ViewManPlan : ViewMan2D
   {
     private ViewMapCreationCallback viewMapCreator;
+    private FrozenStateChangeCallback frozenStateChange;
 
     /// <summary>
     /// Constructor.
@@ -36,6 +37,7 @@ namespace Torvolio.CyCore
     {
       // The callback is shared with the source, so a copy creates its view maps in the same way.
       this.viewMapCreator = source.viewMapCreator;
+      this.frozenStateChange = source.frozenStateChange;
     }
 
     /// <summary>
@@ -92,6 +94,41 @@ namespace Torvolio.CyCore
       get
       {
         return viewMapCreator;
+      }
+    }
+
+    /// <summary>
+    /// Callback told when the view manager is frozen (its view hidden) or unfrozen again.
+    /// </summary>
+    /// <param name="viewMan">The view manager.</param>
+    /// <param name="toFrozen">True when it was frozen, false when unfrozen.</param>
+    public delegate void FrozenStateChangeCallback(ViewMan viewMan, bool toFrozen);
+
+    /// <summary>
+    /// The callback told after <see cref="Freeze"/> and <see cref="UnFreeze"/> (e.g. a plan sheet
+    /// freezes the view managers of the views placed on it); not saved, set again after loading.
+    /// </summary>
+    public virtual ViewManPlan.FrozenStateChangeCallback FrozenStateChange
+    {
+      get { return frozenStateChange; }
+      set { frozenStateChange = value; }
+    }
+
+    public override void Freeze()
+    {
+      base.Freeze();
+      if (frozenStateChange != null)
+      {
+        frozenStateChange(this, true);
+      }
+    }
+
+    public override void UnFreeze()
+    {
+      base.UnFreeze();
+      if (frozenStateChange != null)
+      {
+        frozenStateChange(this, false);
       }
     }
     #endregion

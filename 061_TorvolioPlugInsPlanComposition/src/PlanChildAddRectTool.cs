@@ -76,10 +76,10 @@ internal class PlanChildRectangleTool : ToolRectangle
     Result ret = base.TransferPoint(point);
 
     // The last point has been received, ending?
-    if (this.Count == this.NumberOfPoints)
+    if (this.Count == this.numberOfPoints)
     {
       // Get the corners of the rectangle:
-      Vector3 start = this.StartPoint;
+      Vector3 start = this.Points[0];
       Vector3 end = this.CurrentPoint;
       // Corners are normalised per axis, whatever the drag direction. Example: start (10,50) and
       // end (30,20) give min (10,20) and max (30,50).
@@ -147,7 +147,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
     }
 
     // allow snapping at:
-    this.adjustAtObjectFlags = SnapOnObjectFlags.PolygonPoint;
+    this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
 
     // The fixed corner is transferred after the cursor setup, so the user supplies only the
     // opposite corner.
@@ -176,10 +176,10 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
 
     // create undo entry - as we're modifying the object, we MUST take care of the undo system,
     // at least if this shouldn't happen during the drawing of a polygon.
-    this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, ResourceHelper.GetString("strUndoPlanChildSize"));
+    this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Torvolio.PlugIns.PlanComposition.ResourceHelper.GetString("strUndoPlanChildSize"));
 
     // Get the view
-    ViewMan view = planChild.ViewMap.ViewMan;
+    ViewMan view = planChild.PlanViewMap.ViewMan;
 
     // Disable:
     view.Disable(true);
@@ -188,7 +188,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
     planChild.RemoveRepresentation(view, false);
 
     // update the corners
-    planChild.SetPoints(this.StartPoint, this.CurrentPoint, true);
+    planChild.UpdateContent(this.Points[0], this.CurrentPoint, true);
 
     // Insert the new representation:
     planChild.Insert2DRep(view as ViewMan2D);
@@ -197,7 +197,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
     view.Enable(true);
 
     // Active planChild
-    planChild.ViewMap.ActivePlanChild = this.planChild;
+    planChild.PlanViewMap.ActivePlanChild = this.planChild;
 
     // Closes the entry opened before the change, so removing, resizing and reinserting the
     // representation undo as one step.

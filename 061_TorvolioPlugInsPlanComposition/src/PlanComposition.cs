@@ -191,8 +191,8 @@ namespace Torvolio.PlugIns.PlanComposition
 			tt.ToolName = ResourceHelper.GetString("strPlanChildDeleteTool");
 			// Unlike the other tools, the delete tool is PostFused rather than Immediate, both as
 			// a tool and on the ribbon.
-			tt.ToolType = ToolsData.TypeOfTool.PostFused;
-			tt.RibbonToolType = ToolsData.TypeOfTool.PostFused;
+			tt.ToolType = ToolsData.TypeOfTool.CommandButton;
+			tt.RibbonToolType = ToolsData.TypeOfTool.CommandButton;
 			tt.ToolImageIndex = indexOfPlanChildDeleteTool;
 			tt.ToolTipText = tt.ToolName;
 			tt.SubOrHowTools = new ToolsDataList();
@@ -540,7 +540,7 @@ namespace Torvolio.PlugIns.PlanComposition
 			{
 				// Passing null for the name lets the overload generate a free default name and
 				// show the properties dialog.
-				CreatePlanView(activeView.Document,null);
+				CreatePlanView(activeView.Document,(string)null);
 			}
 			catch(Exception exc)
 			{
@@ -559,7 +559,7 @@ namespace Torvolio.PlugIns.PlanComposition
 			if (activeView != null && activeView.ViewMap is ViewMapPlan && activeView.Document != null)
 			{
 				// create a new etool and push it onto the stack
-				CyCore.Tools.Tool tool = new AddChildTool(activeView.Document, activeView.ActiveFoil, ResourceHelper.GetString("strPlanChild2DSingular"), true);
+				CyCore.Tools.Tool tool = new PlanChildRectangleTool(activeView.Document, activeView.ActiveFoil, ResourceHelper.GetString("strPlanChild2DSingular"), true);
                 activeView.Document.ToolStack.Push(tool, true);
 			}
 		} // OnPlanChild2DTool
@@ -589,7 +589,7 @@ namespace Torvolio.PlugIns.PlanComposition
 					}
 					else if(viewMap is CyCore.ViewMap3D)
 					{
-                        CyCore.Tools.Tool tool = new AddChildTool(activeView.Document, activeView.ActiveFoil, ResourceHelper.GetString("strPlanChild3DSingular"), false, viewMap);
+                        CyCore.Tools.Tool tool = new PlanChildRectangleTool(activeView.Document, activeView.ActiveFoil, ResourceHelper.GetString("strPlanChild3DSingular"), false, viewMap);
 						activeView.Document.ToolStack.Push(tool,true);
 					}
 				}
@@ -605,7 +605,7 @@ namespace Torvolio.PlugIns.PlanComposition
 
                 // Deletion acts only when the active view is the child view itself, not the plan
                 // view that contains it.
-                ViewMapChild vmc = activeView.ViewMap as ViewMapChild;
+                ViewMapComp vmc = activeView.ViewMap as ViewMapComp;
                 if(vmc != null)
                 {
                     planChild = vmc.PlanChild;
@@ -616,7 +616,7 @@ namespace Torvolio.PlugIns.PlanComposition
                             vmp.ActivePlanChild = null;
 
                         // delete plan child
-                        activeView.Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modify,ResourceHelper.GetString("strUndoPlanChildDelete"));
+                        activeView.Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed,ResourceHelper.GetString("strUndoPlanChildDelete"));
                         activeView.Document.Remove(planChild, Document.UndoMode.CreateItem);
                         activeView.Document.DocUndoManager.CloseEntry();
                     }
@@ -662,7 +662,7 @@ namespace Torvolio.PlugIns.PlanComposition
             if (activeView != null)
             {
                 ViewMapPlan vmp = activeView.ViewMap as ViewMapPlan;
-                ViewMapChild vmc2 = activeView.ViewMap as ViewMapChild;
+                ViewMapComp vmc2 = activeView.ViewMap as ViewMapComp;
 
                 isPlanView = vmp != null; 
 				// Delete is enabled either in a plan view with an active child or inside a child
@@ -733,7 +733,7 @@ namespace Torvolio.PlugIns.PlanComposition
 				BPlanChild planChild = bo as BPlanChild;
 				if(planChild != null)
 				{
-					ViewMan childViewMan = planChild.ChildViewMan;
+					ViewManGeo childViewMan = planChild.ChildViewMan as ViewManGeo;
 					if(childViewMan != null)
 					{
 						if(toFrozen)

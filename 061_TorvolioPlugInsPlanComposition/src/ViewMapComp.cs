@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.PlanComposition {
       }
 
         public override void ZoomIn() {
-            ViewMapPlan pViewMap = this.planChild.ViewMap;
+            ViewMapPlan pViewMap = this.planChild.PlanViewMap;
 
             if (pViewMap != null) {
                 pViewMap.ZoomIn();
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.PlanComposition {
 
 
         public override void ZoomOut() {
-            ViewMapPlan pViewMap = this.planChild.ViewMap;
+            ViewMapPlan pViewMap = this.planChild.PlanViewMap;
 
             if (pViewMap != null) {
                 pViewMap.ZoomOut();
@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.PlanComposition {
       /// Zoom à tous les éléments au WP pour afficher l'ensemble du dessin.
       /// </summary>
       public override void ZoomAll() {
-         ViewMapPlan pViewMap = this.planChild.ViewMap;
+         ViewMapPlan pViewMap = this.planChild.PlanViewMap;
 
          if (pViewMap != null) {
             pViewMap.ZoomAll();
@@ -171,7 +171,7 @@ namespace Torvolio.PlugIns.PlanComposition {
 
          // Pans so that the box centre lands at the middle of the frame. The pan steps are
          // measured in device pixels.
-         System.Drawing.Point dcViewCenter = coordTrans.ViewManCtoDC(zoomBox.GetCenter(), minDC, maxDC);
+         System.Drawing.Point dcViewCenter = coordTrans.ViewManCtoDC(zoomBox.GetCenter());
 
          int drawWidth = (drawRect.Right - drawRect.Left) / 2;
          int drawLength = (drawRect.Bottom - drawRect.Top) / 2;
@@ -245,7 +245,7 @@ namespace Torvolio.PlugIns.PlanComposition {
       }
 
       public override void Print() {
-         ViewMapPlan pViewMap = this.planChild.ViewMap;
+         ViewMapPlan pViewMap = this.planChild.PlanViewMap;
 
          if (pViewMap != null) {
             pViewMap.Print();
@@ -272,10 +272,10 @@ namespace Torvolio.PlugIns.PlanComposition {
             // On screen, drawing goes through an off-screen bitmap covering only the part of the
             // frame inside the client area. Printing and image export draw straight onto the
             // target.
-            if (!Torvolio.CyCore.Application.IsPrinting && this.planChild.ViewMap.DrawingToImage == false) {
+            if (!Torvolio.CyCore.Application.IsPrinting && this.planChild.PlanViewMap.DrawingToImage == false) {
 
-               System.Drawing.Rectangle clientRect = planChild.ViewMap.ViewForm.ClientRectangle;
-               System.Drawing.Color backColor = planChild.ViewMap.ViewForm.BackColor;
+               System.Drawing.Rectangle clientRect = planChild.PlanViewMap.ViewForm.ClientRectangle;
+               System.Drawing.Color backColor = planChild.PlanViewMap.ViewForm.BackColor;
                System.Drawing.Rectangle r = this.drawRect;
 
                if (r.IntersectsWith(clientRect)) {
@@ -355,7 +355,7 @@ namespace Torvolio.PlugIns.PlanComposition {
       }
 
       public override void OnPaint(object sender, System.Windows.Forms.PaintEventArgs e) {
-         ViewMapPlan pViewMap = this.planChild.ViewMap;
+         ViewMapPlan pViewMap = this.planChild.PlanViewMap;
 
          if (pViewMap != null) {
             pViewMap.OnPaint(sender, e);
@@ -363,7 +363,7 @@ namespace Torvolio.PlugIns.PlanComposition {
       }
 
       public override void Repaint(System.Drawing.Graphics graphics) {
-         ViewMapPlan pViewMap = this.planChild.ViewMap;
+         ViewMapPlan pViewMap = this.planChild.PlanViewMap;
          if (pViewMap != null) {
             if (graphics != null) {
                // The sheet view paints in its own coordinates, so the frame offset is reset to

@@ -111,12 +111,6 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Same(CyApp.ActiveDocument, view.Document);
                 Assert.NotNull(view.ViewMap);
             }
-            // The toolbar stand-in leaves the items of the strips it replaced to the finalizer, which disposes their
-            // controls through this thread's window messages: they are finalized while this thread still answers them.
-            Thread collect = new Thread(() => { GC.Collect(); GC.WaitForPendingFinalizers(); });
-            collect.Start();
-            while (!collect.Join(10))
-                System.Windows.Forms.Application.DoEvents();
         }
 
         static IEnumerable<Control> AllControls(Control parent)

@@ -16,7 +16,7 @@ namespace ab
     /// A section pair that can also take extra sections whose rafters join the pairing of the two
     /// main sections.
     /// </summary>
-    internal class ExtendedSectionPair : h
+    internal class ExtendedSectionPair : SectionPair
     {
         public Torvolio.CyCore.Collections.BaseObjectCollList mExtSections = new Torvolio.CyCore.Collections.BaseObjectCollList();
         public ExtendedSectionPair(FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s1, FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s2) : base(s1, s2)
@@ -59,11 +59,11 @@ namespace ab
         /// to section 1's reference edge. Rafters of section 1 that fall in an existing plane only
         /// join its first list.
         /// </summary>
-        public override f CreateRafterPairs()
+        public override FenviVan.MelvaTix.IxreTia.CreasePieceArray CreateRafterPairs()
         {
             // Pairing tolerance of 1 mm, assuming the model works in metres.
             double lambdaEps = 0.001;//0.1cm
-            var rPairs = new f();
+            var rPairs = new FenviVan.MelvaTix.IxreTia.CreasePieceArray();
             Torvolio.CyNcStruct.Lib3D.RayXYZArray rafterRays1 = new Torvolio.CyNcStruct.Lib3D.RayXYZArray();
             Torvolio.CyNcStruct.Lib3D.RayXYZArray rafterRays2 = new Torvolio.CyNcStruct.Lib3D.RayXYZArray();
             RafterComputeAxisArrayOneSectionEx(mSec1, ref rafterRays1);
@@ -83,7 +83,7 @@ namespace ab
                 Torvolio.CyMath.Vector3 rpo, rpn;
                 if (rp == null)
                 {
-                    rp = new E(this, r.Org, l1v);
+                    rp = new FenviVan.MelvaTix.IxreTia.CreasePiece(this, r.Org, l1v);
                     var o1 = l1.PerpendicularPoint(r.Org);
                     var o2 = l2.PerpendicularPoint(r.Org);
                     rp.mBaseAxis = new RayXYZ(true, o1, o2);
@@ -126,7 +126,7 @@ namespace ab
         /// Builds purlin pairs from the roof surfaces of both sections and all extra sections,
         /// expressed in the frame of section 1's reference edge.
         /// </summary>
-        public override f RafterComputeAxisArray()
+        public override FenviVan.MelvaTix.IxreTia.CreasePieceArray RafterComputeAxisArray()
         {
             var l1 = mSec1.SectionProperties.Data.ReferenceEdge;
             var l2 = mSec2.SectionProperties.Data.ReferenceEdge;
@@ -141,7 +141,7 @@ namespace ab
                 GetRoofSurfaces(mInv, b1, surfs2d);
             }
             var rPairs = CreateSeperateVectors(m, surfs2d);
-            var resPurlinPairs = new f();
+            var resPurlinPairs = new FenviVan.MelvaTix.IxreTia.CreasePieceArray();
             if (rPairs == null)
                 return resPurlinPairs;
             var rafterRays1 = new Torvolio.CyNcStruct.Lib3D.RayXYZArray();

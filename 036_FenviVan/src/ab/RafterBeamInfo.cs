@@ -30,7 +30,7 @@ namespace ab {
 		/// </summary>
 		public Torvolio.CyMath.Matrix34 beamMatInv;
 		public Torvolio.CyMath.Matrix34 beamMat;
-		public D axisEdgeRefs;
+		public FenviVan.MelvaTix.IxreTia.CreasePieceRef axisEdgeRefs;
 		public Torvolio.CyRoof.CyRoofSurface parentSurface;
 		public FenviVan.MelvaTix.Elements.Roof.BaseRoofCrease parentCrease;
 		public bool isCutedOnHipEdge;

@@ -28,7 +28,7 @@ namespace ab
     /// </summary>
     internal class SectionPairCollection : System.Collections.CollectionBase
     {
-        public int Add(h p)
+        public int Add(SectionPair p)
         {
             return List.Add(p);
         }
@@ -46,12 +46,12 @@ namespace ab
         /// Finds the first pair that contains either section on either side, not only a pair
         /// holding exactly s1 and s2. Returns null if there is none.
         /// </summary>
-        public h IsExistObjWithSameSection(FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s1, FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s2)
+        public SectionPair IsExistObjWithSameSection(FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s1, FenviVan.MelvaTix.Elements.Roof.BaseRoofSection s2)
         {
             foreach (var j in List)
             {
                 // Assumes every entry is an h. Any other entry would give a null p and throw.
-                h p = j as h;
+                SectionPair p = j as SectionPair;
                 if (p.mSec1.Equals(s1) || p.mSec1.Equals(s2))
                     return p;
                 if (p.mSec2 != null)
@@ -62,11 +62,11 @@ namespace ab
             }
             return null;
         }
-        public h this[int i]
+        public SectionPair this[int i]
         {
             get
             {
-                return (h)List[i];
+                return (SectionPair)List[i];
             }
             set
             {

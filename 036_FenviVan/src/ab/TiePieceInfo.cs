@@ -23,7 +23,7 @@ namespace ab {
 	/// </summary>
 	internal class TiePieceInfo {
 		public FenviVan.MelvaTix.IxreTia.TiePiece tiePieceTemplate;
-		public e cutInfo;
+		public FenviVan.MelvaTix.IxreTia.ClipPlanePair cutInfo;
 		public TiePieceInfo neighBour;
 		public FenviVan.MelvaTix.Elements.Beams.BeamTiePiece parentTiePice;
 		/// <summary>
@@ -34,12 +34,12 @@ namespace ab {
 		public bool drillPurlinsPlaced;
 		public TiePieceInfo(FenviVan.MelvaTix.IxreTia.TiePiece template, Torvolio.CyMath.PlanePN plane1, Torvolio.CyMath.PlanePN plane2) {
 			this.tiePieceTemplate = template;
-			this.cutInfo = new e(plane1, plane2);
+			this.cutInfo = new FenviVan.MelvaTix.IxreTia.ClipPlanePair(plane1, plane2);
 		}
 		public TiePieceInfo(FenviVan.MelvaTix.IxreTia.TiePiece template, Torvolio.CyMath.PlanePN plane1, Torvolio.CyMath.PlanePN plane2, TiePieceInfo neighBour) {
 			this.tiePieceTemplate = template;
 			this.neighBour = neighBour;
-			this.cutInfo = new e(plane1, plane2);
+			this.cutInfo = new FenviVan.MelvaTix.IxreTia.ClipPlanePair(plane1, plane2);
 		}
 
 		/// <summary>

@@ -35,8 +35,8 @@ namespace ab {
 			this.parentReplacementHole = hole;
 			// A hole tagged with G points to its chimney. Any other tag is used directly when it
 			// is an AECElement, and otherwise gives null.
-			if (((Torvolio.CyRoof.Poly3W)hole).Tag is G) {
-				this.parentReplacementElement = ((G)((Torvolio.CyRoof.Poly3W)hole).Tag).chimney;
+			if (((Torvolio.CyRoof.Poly3W)hole).Tag is FenviVan.MelvaTix.IxreTia.ChimneyReplacementTag) {
+				this.parentReplacementElement = ((FenviVan.MelvaTix.IxreTia.ChimneyReplacementTag)((Torvolio.CyRoof.Poly3W)hole).Tag).chimney;
 			}
 			else {
 				this.parentReplacementElement = ((Torvolio.CyRoof.Poly3W)hole).Tag as Torvolio.CaltaRa.Elements.AECElement;

@@ -118,6 +118,18 @@ namespace Torvolio.CyCore.Collections
 			}
 		}
 
+		/// <summary>
+		/// The view manager whose <see cref="ViewMan.ViewManGuid"/> is the key; null when none is.
+		/// </summary>
+		public ViewMan GetByKey(Guid viewManGuid)
+		{
+			for (int i = 0; i < this.count; i++)
+			{
+				if (this.items[i] != null && this.items[i].ViewManGuid == viewManGuid) return this.items[i];
+			}
+			return null;
+		}
+
 		public virtual int Add(ViewMan value)
 		{
 			this.CheckWritable();

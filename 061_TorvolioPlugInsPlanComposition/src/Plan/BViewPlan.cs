@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					BPlanChild bPlanChild = BaseObjectList[i] as BPlanChild;
 					if(bPlanChild!=null)
 					{
-						BViewPlanChild bViewPlanChild = bPlanChild.BaseViewPlanChild;
+						BViewPlanChild bViewPlanChild = bPlanChild.ViewPlanChild;
 						if(bViewPlanChild!=null)
 						{
 							// The child's view object is removed from the document before the
@@ -215,10 +215,10 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 			BViewPlan clone = new BViewPlan(this);
 			// The undo copy drops the visible-categories and visible-foils settings, so undo does
 			// not restore view visibility.
-			ViewVisibleCategories viewVisibleCategories = clone.Properties.GetTypedObject(typeof(ViewVisibleCategories)) as ViewVisibleCategories;
+			ViewVisibilitySettings.CategoriesData viewVisibleCategories = clone.Properties.GetTypedObject(typeof(ViewVisibilitySettings.CategoriesData)) as ViewVisibilitySettings.CategoriesData;
 			if(viewVisibleCategories!=null)
 				clone.Properties.Remove(viewVisibleCategories);
-			ViewVisibleFoils viewVisibleFoils = clone.Properties.GetTypedObject(typeof(ViewVisibleFoils)) as ViewVisibleFoils;
+			ViewVisibilitySettings.FoilsData viewVisibleFoils = clone.Properties.GetTypedObject(typeof(ViewVisibilitySettings.FoilsData)) as ViewVisibilitySettings.FoilsData;
 			if(viewVisibleFoils!=null)
 				clone.Properties.Remove(viewVisibleFoils);
 			return clone;
@@ -239,7 +239,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 		{
 			try
 			{
-				ViewManPlan viewMan = objectDocument.ViewManContainer[viewManGuid] as ViewManPlan;
+				ViewManPlan viewMan = objectDocument.ViewManContainer.GetByKey(viewManGuid) as ViewManPlan;
 				if(viewMan==null)
 					throw new SerializationException("No viewmanager deserialized!");
 
@@ -354,9 +354,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					BPlanChild child = _child as BPlanChild;
 					if(child!=null)
 					{
-						child.OnSetStateData(child.VerticalRecenter, 
-							child.HorizontalRecenter, 
-							true);
+						child.UpdateContent(child.Corner1, child.Corner2, false);
 					}
 				}
 			}
@@ -399,7 +397,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				// Falls back to the default line style when the sheet has no own line properties.
 				LineProperties lineProps = sheetProps.LineProps ?? LineProperties.Default;
 
-				V2DObjectBehaviorFlags viewBehaviorFlags = V2DObjectBehaviorFlags.ViewPredefinedObject|V2DObjectBehaviorFlags.ContainerPredefinedObject;
+				V2DObjectBehaviorFlags viewBehaviorFlags = V2DObjectBehaviorFlags.Visible|V2DObjectBehaviorFlags.Fixed;
 
 				// The border is the sheet size times the scale, anchored at the origin. For
 				// example, a 420 x 297 sheet at scale 2 gives corners (0,0), (840,0), (840,594)
@@ -446,10 +444,10 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				// Füge den BViewPlanChilds Rechnung, die ev. auch von einem Spielfeld aus bearbeitet
 				// werden.
 
-				ViewMapDesign viewMapDesign = view.ViewMap as ViewMapDesign;
+				ViewMapComp viewMapDesign = view.ViewMap as ViewMapComp;
 				if(viewMapDesign!=null && viewMapDesign.PlanChild!=null)
 				{
-					ViewMapPlan viewMapPlan = viewMapDesign.PlanChild.ViewMapPlan;
+					ViewMapPlan viewMapPlan = viewMapDesign.PlanChild.PlanViewMap;
 					if(viewMapPlan!=null && viewMapPlan.ActivePlanChild!=null)
 					{
 						viewMapPlan.ActivePlanChild = null;

@@ -53,9 +53,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					if (this.activePlanChild != null)
 					{
 						this.activePlanChild.IsSelected = false;
-						if (this.activePlanChild.Frame != null)
+						if (this.activePlanChild.V2DChild != null)
 						{
-							BBox2 boundingRect = this.activePlanChild.Frame.GetDrawingRect(this.ViewMan2D, this);
+							BBox2 boundingRect = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
 							Point point = ViewManCtoDC(boundingRect.min);
 							Point point2 = ViewManCtoDC(boundingRect.max);
 							// The corners are normalised with Min and Abs because the device Y
@@ -74,9 +74,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					if (this.activePlanChild != null)
 					{
 						this.activePlanChild.IsSelected = true;
-						if (this.activePlanChild.Frame != null)
+						if (this.activePlanChild.V2DChild != null)
 						{
-							BBox2 boundingRect2 = this.activePlanChild.Frame.GetDrawingRect(this.ViewMan2D, this);
+							BBox2 boundingRect2 = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
 							Point point3 = ViewManCtoDC(boundingRect2.min);
 							Point point4 = ViewManCtoDC(boundingRect2.max);
 							rectangle = new Rectangle(Math.Min(point3.X, point4.X), Math.Min(point3.Y, point4.Y), Math.Abs(point3.X - point4.X), Math.Abs(point3.Y - point4.Y));
@@ -213,43 +213,11 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 			{
 				return true;
 			}
-			if (tool is Torvolio.CyCore.Guides.GuideArcTool)
+			if (tool is Torvolio.CyCore.Guides.ToolGuide)
 			{
 				return true;
 			}
-			if (tool is Torvolio.CyCore.Guides.GuideCircleTool)
-			{
-				return true;
-			}
-			if (tool is Torvolio.CyCore.Guides.GuideElementTool)
-			{
-				return true;
-			}
-			if (tool is Torvolio.CyCore.Guides.GuideEllipseTool)
-			{
-				return true;
-			}
-			if (tool is Torvolio.CyCore.Guides.GuideLineTool)
-			{
-				return true;
-			}
-			if (tool is Torvolio.CyCore.Guides.GuideRectTool)
-			{
-				return true;
-			}
-			if (tool is ToolReshapeEdgeTranslation)
-			{
-				return true;
-			}
-			if (tool is ToolReshapeObject)
-			{
-				return true;
-			}
-			if (tool is ToolReshapePointDeletion)
-			{
-				return true;
-			}
-			if (tool is ToolReshapePointInsertion)
+			if (tool is ToolReshapeableObject)
 			{
 				return true;
 			}
@@ -424,7 +392,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				snapInfo.Point2D = new Vector2(base.ViewMan2D.WCtoViewManC(point));
 				// Snapping to objects is tried first. Grid snapping is used only when no object
 				// was hit.
-				if (base.SnapOnObjects(point, snapInfo))
+				if (base.Snap(point, snapInfo, new ObjectDetectionArgs(snap.SnapableObjects)))
 				{
 					return true;
 				}
@@ -484,10 +452,10 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				Point point;
 				// Frame hit testing runs only with no tool active. A corner index of 0 or more
 				// means resize; otherwise the hit is on the frame body and means move.
-				if (this.ToolStack.IsEmpty && this.activePlanChild.Frame != null)
+				if (this.ToolStack.IsEmpty && this.activePlanChild.V2DChild != null)
 				{
 					point = new Point(e.X, e.Y);
-					if (this.activePlanChild.Frame.FrameHitTest(this, point, ref this.hitCornerIndex))
+					if (this.activePlanChild.V2DChild.FrameHitTest(this, point, ref this.hitCornerIndex))
 					{
 						if (this.hitCornerIndex >= 0)
 						{
@@ -569,30 +537,30 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				BPlanChild bPlanChild2 = this.activePlanChild;
 				this.ActivePlanChild = null;
 				Vector3 p = new Vector3();
-				p.z = bPlanChild2.StartPoint.z;
+				p.z = bPlanChild2.Corner1.z;
 				// The fixed point is the corner opposite the one that was hit: 0 is max/max, 1 is
 				// max/min, 2 is min/min, and anything else is min/max.
 				if (this.hitCornerIndex == 0)
 				{
-					p.x = Math.Max(bPlanChild2.StartPoint.x, bPlanChild2.EndPoint.x);
-					p.y = Math.Max(bPlanChild2.StartPoint.y, bPlanChild2.EndPoint.y);
+					p.x = Math.Max(bPlanChild2.Corner1.x, bPlanChild2.Corner2.x);
+					p.y = Math.Max(bPlanChild2.Corner1.y, bPlanChild2.Corner2.y);
 				}
 				else if (this.hitCornerIndex == 1)
 				{
-					p.x = Math.Max(bPlanChild2.StartPoint.x, bPlanChild2.EndPoint.x);
-					p.y = Math.Min(bPlanChild2.StartPoint.y, bPlanChild2.EndPoint.y);
+					p.x = Math.Max(bPlanChild2.Corner1.x, bPlanChild2.Corner2.x);
+					p.y = Math.Min(bPlanChild2.Corner1.y, bPlanChild2.Corner2.y);
 				}
 				else if (this.hitCornerIndex == 2)
 				{
-					p.x = Math.Min(bPlanChild2.StartPoint.x, bPlanChild2.EndPoint.x);
-					p.y = Math.Min(bPlanChild2.StartPoint.y, bPlanChild2.EndPoint.y);
+					p.x = Math.Min(bPlanChild2.Corner1.x, bPlanChild2.Corner2.x);
+					p.y = Math.Min(bPlanChild2.Corner1.y, bPlanChild2.Corner2.y);
 				}
 				else
 				{
-					p.x = Math.Min(bPlanChild2.StartPoint.x, bPlanChild2.EndPoint.x);
-					p.y = Math.Max(bPlanChild2.StartPoint.y, bPlanChild2.EndPoint.y);
+					p.x = Math.Min(bPlanChild2.Corner1.x, bPlanChild2.Corner2.x);
+					p.y = Math.Max(bPlanChild2.Corner1.y, bPlanChild2.Corner2.y);
 				}
-				Tool tool2 = new PlanChildSizeTool(bPlanChild2.Document, bPlanChild2.Foil, ResourceHelper.GetString("strUndoPlanChildSize"), bPlanChild2, p);
+				Tool tool2 = new PlanChildResizeTool(bPlanChild2.Document, bPlanChild2.Foil, ResourceHelper.GetString("strUndoPlanChildSize"), bPlanChild2, p);
 				this.ToolStack.Push(tool2, true);
 				this.isSizeHover = false;
 				return;
@@ -643,7 +611,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					return;
 				}
 			}
-			bViewPlan.Hook_OnClosed();
+			bViewPlan.RemovePlanChilds();
 		}
 		public override ObjectToolTipInfo GetToolTipInfoAtPoint(Point point)
 		{
@@ -680,7 +648,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				BViewPlan bViewPlan = this.viewFoil as BViewPlan;
 				if (bViewPlan != null)
 				{
-					bViewPlan.Hook_OnClosed();
+					bViewPlan.RemovePlanChilds();
 				}
 				e.Cancel = false;
 			}
@@ -741,9 +709,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 								Rectangle rectangle;
 								if (this.activePlanChild != null)
 								{
-									if (this.activePlanChild.Frame != null)
+									if (this.activePlanChild.V2DChild != null)
 									{
-										BBox2 boundingRect = this.activePlanChild.Frame.GetDrawingRect(this.ViewMan2D, this);
+										BBox2 boundingRect = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
 										Point point3 = ViewManCtoDC(boundingRect.min);
 										Point point4 = ViewManCtoDC(boundingRect.max);
 										rectangle = new Rectangle(Math.Min(point3.X, point4.X), Math.Min(point3.Y, point4.Y), Math.Abs(point3.X - point4.X), Math.Abs(point3.Y - point4.Y));
@@ -757,9 +725,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 								}
 								this.activePlanChild = bPlanChild;
 								this.activePlanChild.IsSelected = true;
-								if (this.activePlanChild.Frame != null)
+								if (this.activePlanChild.V2DChild != null)
 								{
-									BBox2 boundingRect2 = this.activePlanChild.Frame.GetDrawingRect(this.ViewMan2D, this);
+									BBox2 boundingRect2 = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
 									Point point5 = ViewManCtoDC(boundingRect2.min);
 									Point point6 = ViewManCtoDC(boundingRect2.max);
 									rectangle = new Rectangle(Math.Min(point5.X, point6.X), Math.Min(point5.Y, point6.Y), Math.Abs(point5.X - point6.X), Math.Abs(point5.Y - point6.Y));
@@ -785,9 +753,9 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 			if (this.activePlanChild != null)
 			{
 				Rectangle rectangle2;
-				if (this.activePlanChild.Frame != null)
+				if (this.activePlanChild.V2DChild != null)
 				{
-					BBox2 boundingRect3 = this.activePlanChild.Frame.GetDrawingRect(this.ViewMan2D, this);
+					BBox2 boundingRect3 = this.activePlanChild.V2DChild.GetDrawingRect(this.ViewMan2D, this);
 					Point point7 = ViewManCtoDC(boundingRect3.min);
 					Point point8 = ViewManCtoDC(boundingRect3.max);
 					rectangle2 = new Rectangle(Math.Min(point7.X, point8.X), Math.Min(point7.Y, point8.Y), Math.Abs(point7.X - point8.X), Math.Abs(point7.Y - point8.Y));

@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				this.scale = value;
 			}
 		}
-		public ViewPlanProperties() : base(typeof(BViewPlan), AreaType.NoArea)
+		public ViewPlanProperties() : base(typeof(BViewPlan), 0)
 		{
 		}
 		/// <summary>

@@ -34,6 +34,14 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
         private IContainer components;
 
         /// <summary>
+        /// Creates the page with its controls.
+        /// </summary>
+        public ViewPlanPropertiesPage()
+        {
+            InitializeComponent();
+        }
+
+        /// <summary>
         /// Clean up any resources being used.
         /// </summary>
         /// <param name="disposing">

@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
         /// Creates a ViewPlanSheetProperties object.
         /// </summary>
         public ViewPlanSheetProperties()
-            : base(typeof(BViewPlan), CyObjectType.BlockInstance)
+            : base(typeof(BViewPlan), 0)
         {
             line = new LineProperties();
             // The page settings come from this PrinterSettings object's defaults, so both start

@@ -29,6 +29,11 @@ public abstract class BPlanChild : BaseObject
 
     protected Guid viewGuid;
 
+    /// <summary>
+    /// The name of the view the child was made from (empty without one).
+    /// </summary>
+    protected string refViewName;
+
     internal virtual ViewMapPlan PlanViewMap => viewMapPlan;
 
     internal virtual V2DPlanChild V2DChild => v2dPlanChild;
@@ -78,7 +83,7 @@ public abstract class BPlanChild : BaseObject
         }
     }
 
-    internal ViewMan ChildViewMan => base.objectDocument.ViewManContainer[viewManPlanChildGuid];
+    internal ViewMan ChildViewMan => base.objectDocument.ViewManContainer.GetByKey(viewManPlanChildGuid);
 
     protected PlanChildProperties PlanChildProps => objectProps.GetTypedObject(typeof(PlanChildProperties)) as PlanChildProperties;
 
@@ -235,7 +240,7 @@ public abstract class BPlanChild : BaseObject
         base.OnDeserializationFinished();
         // The sheet view map is taken as the first map of the saved sheet view manager; a missing
         // manager or a first map of another type aborts loading.
-        ViewManPlan viewMan = Document.ViewManContainer[viewManPlanGuid] as ViewManPlan;
+        ViewManPlan viewMan = Document.ViewManContainer.GetByKey(viewManPlanGuid) as ViewManPlan;
         if (viewMan == null)
         {
             throw new BaseNullReferenceException("ViewManPlan not found during deserialization");

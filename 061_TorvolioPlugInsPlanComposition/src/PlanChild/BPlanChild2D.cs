@@ -264,15 +264,15 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
 
             // construct line to add
             Line2 line2 = new Line2(new Vector2(
-                vmp.WCtoViewManC(this.p1)), new Vector2(
-                vmp.WCtoViewManC(this.p2)));
+                vmp.WCtoViewManC(this.Corner1)), new Vector2(
+                vmp.WCtoViewManC(this.Corner2)));
             // The frame is drawn as a line from p1 to p2, converted to plan viewman coordinates,
             // and is selectable.
             this.v2dPlanChild = new V2DPlanChild(
                 line2, this.PlanChildProps.LineProps,
                 V2DObjectBehaviorFlags.Selectable |
-                V2DObjectBehaviorFlags.SkipOnCoincidence |
-                V2DObjectBehaviorFlags.DynamicallySelectable);
+                V2DObjectBehaviorFlags.SupportObject |
+                V2DObjectBehaviorFlags.Visible);
             // insert
             vmp.InsertV2DObject(this, this.v2dPlanChild);
         }
@@ -372,9 +372,9 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                             ViewMan2D.Representation2D rep2D = v2dMan.RepresentationFlags;
                             // Each flag counts as set only if its bit is present in the
                             // representation flags.
-                            props2D.Exact3DObjects = ViewMan2D.Representation2D.Exact3D == (rep2D & ViewMan2D.Representation2D.Exact3D);
-                            props2D.Contour3DObjects = ViewMan2D.Representation2D.Contour3D == (rep2D & ViewMan2D.Representation2D.Contour3D);
-                            props2D.SectionHiddenLine = ViewMan2D.Representation2D.SectionHiddenLines == (rep2D & ViewMan2D.Representation2D.SectionHiddenLines);
+                            props2D.Exact3DObjects = ViewMan2D.Representation2D.MeshObjectsExact == (rep2D & ViewMan2D.Representation2D.MeshObjectsExact);
+                            props2D.Contour3DObjects = ViewMan2D.Representation2D.MeshObjectsContour == (rep2D & ViewMan2D.Representation2D.MeshObjectsContour);
+                            props2D.SectionHiddenLine = ViewMan2D.Representation2D.HiddenLineSection == (rep2D & ViewMan2D.Representation2D.HiddenLineSection);
                         }
                     }
                     // init new member
@@ -412,27 +412,27 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                     ViewMan2D.Representation2D rep2D = v2dMan.RepresentationFlags;
                     if (planProps2D.Exact3DObjects)
                     {
-                        rep2D |= ViewMan2D.Representation2D.Exact3D;
+                        rep2D |= ViewMan2D.Representation2D.MeshObjectsExact;
                     }
                     else
                     {
-                        rep2D &= ~ViewMan2D.Representation2D.Exact3D;
+                        rep2D &= ~ViewMan2D.Representation2D.MeshObjectsExact;
                     }
                     if (planProps2D.Contour3DObjects)
                     {
-                        rep2D |= ViewMan2D.Representation2D.Contour3D;
+                        rep2D |= ViewMan2D.Representation2D.MeshObjectsContour;
                     }
                     else
                     {
-                        rep2D &= ~ViewMan2D.Representation2D.Contour3D;
+                        rep2D &= ~ViewMan2D.Representation2D.MeshObjectsContour;
                     }
                     if (planProps2D.SectionHiddenLine)
                     {
-                        rep2D |= ViewMan2D.Representation2D.SectionHiddenLines;
+                        rep2D |= ViewMan2D.Representation2D.HiddenLineSection;
                     }
                     else
                     {
-                        rep2D &= ~ViewMan2D.Representation2D.SectionHiddenLines;
+                        rep2D &= ~ViewMan2D.Representation2D.HiddenLineSection;
                     }
                     v2dMan.RepresentationFlags = rep2D;
                 }// end: child-viewmap processed
@@ -450,7 +450,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                 // or fixed-scale state, without an undo entry.
                 if (updateViewMap) // update to new dimensions
                 {
-                    this.UpdateContent(this.p1, this.p2, false);
+                    this.UpdateContent(this.Corner1, this.Corner2, false);
                 }
             }
         }
@@ -482,7 +482,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             // store props (cast to BViewChild is ok)
             //
-            BViewPlanChild.ViewMap2DChild vpm2DC = viewMapChild as BViewPlanChild.ViewMap2DChild;
+            ViewMapComp vpm2DC = viewMapChild as ViewMapComp;
             if (vpm2DC != null)
             {   // get viewport coordinates from viewmap 
                 // The stored viewport is refreshed from the live viewmap before writing, so
@@ -500,7 +500,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
         /// <returns>viewFoil</returns>
         public BView GetViewFoil()
         {
-            return this.viewFoil;
+            return this.ViewPlanChild;
         }
 
         /// <summary>
@@ -610,7 +610,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                 //
                 // get datacasted viewmap
                 //
-                BViewPlanChild.ViewMap2DChild vmpChild = this.viewMapChild as BViewPlanChild.ViewMap2DChild;
+                ViewMapComp vmpChild = this.viewMapChild as ViewMapComp;
                 // Without a child viewmap or plan viewmap there is nothing to rescale. The method
                 // returns here, and P1/P2 are then not updated either.
                 if (vmpChild == null || this.viewMapPlan == null)
@@ -782,7 +782,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             // construct coord-transform according to child-viewman
             //
-            BViewPlanChild.ViewMap2DChild newViewChild = new BViewPlanChild.ViewMap2DChild(
+            ViewMapComp newViewChild = new ViewMapComp(
                 this.viewMapPlan.View, refViewMan,
                 this, childRect);
 
@@ -847,7 +847,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             if (refViewMap2D == null && this.FixedScale)
             {
                 // causes update of rect and viewport, see impl. above
-                this.UpdateContent(this.p1, this.p2, false);
+                this.UpdateContent(this.Corner1, this.Corner2, false);
             }
         }
 
@@ -907,7 +907,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             // construct coord-transform according to child-viewman
             //
-            BViewPlanChild.ViewMap2DChild newViewChild = new BViewPlanChild.ViewMap2DChild(
+            ViewMapComp newViewChild = new ViewMapComp(
                 this.viewMapPlan.View, viewMan2DChild,
                 this, childRect);
 
@@ -948,7 +948,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             // update plan-child's geo-information to handle fixed scale-state
             //
-            this.UpdateContent(this.p1, this.p2, false);
+            this.UpdateContent(this.Corner1, this.Corner2, false);
         }
 
         /// <summary>
@@ -959,8 +959,8 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             // restore viewman of object
             //
-            ViewMan2D viewMan2DChild = Document.ViewManContainer[
-                this.viewManPlanChildGuid] as ViewMan2D;
+            ViewMan2D viewMan2DChild = Document.ViewManContainer.GetByKey(
+                this.viewManPlanChildGuid) as ViewMan2D;
             // The child view manager is looked up by its stored GUID. A missing or non-2D entry
             // makes loading fail.
             if (viewMan2DChild == null)
@@ -981,7 +981,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             }
             // reassign RelView
             newFoil.PlanChild = this;
-            newFoil.SetRelView(this.viewMapPlan.View);
+            newFoil.View = this.viewMapPlan.View;
 
             // step 2, add foil, foil's style to document, BIM check
             ViewAECProperties vaecProps = this.Properties.GetTypedObject(typeof(
@@ -1001,7 +1001,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             //
             // construct coord-transform according to child-viewman
             //
-            BViewPlanChild.ViewMap2DChild newViewChild = new BViewPlanChild.ViewMap2DChild(
+            ViewMapComp newViewChild = new ViewMapComp(
                 this.viewMapPlan.View, viewMan2DChild,
                 this, childRect);
 

@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 			base.OnDeserializationFinished();
 
 			// Restore cross-references.
-			view = Document.Views[viewGuid];
+			view = Document.Views.GetByKey(viewGuid);
 		} // OnDeserializationFinished
 
 		/// <summary>
@@ -178,7 +178,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 			else {
 				// For scene maps the ViewMan must be a ViewMapCollList. Any other type makes the
 				// cast throw InvalidCastException.
-				if (View.ViewMap is ViewMapScene) {
+				if (View.ViewMap is ViewMap3D) {
 					return ((ViewMapCollList)viewMan).Contains(view.ViewMap);
 				}
 
@@ -190,7 +190,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 					if (foil != null) {
 						foreach (IBaseObject obj in foil.BaseObjectList) {
 							BPlanChild pc = obj as BPlanChild;
-							if (pc != null && pc.BFoil == this) {
+							if (pc != null && pc.ViewPlanChild == this) {
 								return ((ViewMapCollList)viewMan).Contains(pc.ViewMapChild);
 							}
 						}
@@ -275,7 +275,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 			}
 
 			// now we have to re-create cross-refs between the created clones
-			foreach (IBaseObject childObj in baseObjectList) {
+			foreach (IBaseObject childObj in BaseObjectList) {
 				BaseObject bo = (BaseObject)childObj;
 
 				// take care of section cutt text
@@ -330,7 +330,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 				// Without a plan child, or when its 2D view manager is not a ViewMan2D, a default
 				// Plane is returned.
 				if (planChild != null) {
-					ViewMan2D viewMan = planChild.CHViewMan2D as ViewMan2D;
+					ViewMan2D viewMan = planChild.ChildViewMan as ViewMan2D;
 					if (viewMan == null) {
 						return new Plane();
 					}

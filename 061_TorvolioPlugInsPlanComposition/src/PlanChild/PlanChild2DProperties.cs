@@ -18,7 +18,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 		/// Initializes a new instance of the PlanChild2DProperties class.
 		/// </summary>
 		public PlanChild2DProperties() :
-			base(typeof(BPlanChild2D)) {
+			base(typeof(BPlanChild2D), 0) {
 		} // PlanChild2DProperties
 
 		/// <summary>

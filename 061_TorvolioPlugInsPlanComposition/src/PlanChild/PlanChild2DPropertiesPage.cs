@@ -39,6 +39,14 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 		/// </summary>
 		private System.ComponentModel.IContainer components = null;
 
+		/// <summary>
+		/// Creates the page with its controls; the scales are those of the cboScale items (1:1000 ... 1:25).
+		/// </summary>
+		public PlanChild2DPropertiesPage() {
+			scales = new double[] { 1000, 500, 200, 100, 50, 25 };
+			InitializeComponent();
+		}
+
 		/// <summary> 
 		/// Clean up any resources being used.
 		/// </summary>

@@ -29,7 +29,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 		/// Initializes a new instance of the PlanChildProperties class.
 		/// </summary>
 		public PlanChildProperties() :
-			base(typeof(BPlanChild)) {
+			base(typeof(BPlanChild), 0) {
 			// LineProps is created here and in the copy constructor, so both construction paths
 			// give a non-null instance.
 			lineProps = new LineProperties();

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
 
                 if (basePlanChild != null)
                 {
-                    Plan.Plan plan = basePlanChild.ViewMapChild as Plan.Plan;
+                    ViewMapComp plan = basePlanChild.ViewMapChild as ViewMapComp;
 
                     if (plan != null)
                     {
@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
 
                 if (planchild != null)
                 {
-                    Plan.Plan plan = planchild.ViewMapChild as Plan.Plan;
+                    ViewMapComp plan = planchild.ViewMapChild as ViewMapComp;
 
                     // Example: a plan view scale of 100 over a child view scale of 50 draws the
                     // child at factor 2.
@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                     // as well, so the child follows its own plan scaling.
                     if (!planchild.FixedScale && plan != null)
                     {
-                        scale *= plan.Transformation.ScaleX / planchild.PlanViewMap.Transformation.ScaleX;
+                        scale *= plan.CoordinateTransformation.ScaleX / planchild.PlanViewMap.CoordinateTransformation.ScaleX;
                     }
 
                     Matrix4 matrix = Matrix4.Scaling(scale, scale, 1.0);
@@ -92,8 +92,8 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                     {
                         // The plan offsets are divided by this plan's scale; y is subtracted
                         // because the y axis runs the other way.
-                        trans.x += plan.Transformation.OffsetX / planchild.PlanViewMap.Transformation.ScaleX;
-                        trans.y -= plan.Transformation.OffsetY / planchild.PlanViewMap.Transformation.ScaleY;
+                        trans.x += plan.CoordinateTransformation.OffsetX / planchild.PlanViewMap.CoordinateTransformation.ScaleX;
+                        trans.y -= plan.CoordinateTransformation.OffsetY / planchild.PlanViewMap.CoordinateTransformation.ScaleY;
                     }
 
                     matrix.PostTranslate(trans);
@@ -190,7 +190,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
         /// This constructor keeps the given line without copying it.
         /// </summary>
         private V2DPlanChild(Line2 line, LineProperties lineProperties) :
-            base(V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Committable)
+            base(V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Visible)
         {
             this.line = line;
             this.lineProperties = lineProperties;
@@ -294,9 +294,9 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
 
             Rectangle rect = new Rectangle(p, size);
 
-            if (planChild.ViewMapChild is Plan.Plan)
+            if (planChild.ViewMapChild is ViewMapComp)
             {
-                ((Plan.Plan)planChild.ViewMapChild).DrawChild(graphics, rect);
+                ((ViewMapComp)planChild.ViewMapChild).DrawChild(graphics, rect);
             }
 
             // The active child gets black corner handles and gray side bars just outside the frame

@@ -38,8 +38,8 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       this.planChild = planChild;
 
       // Cache boundaries:
-      Vector3 min = planChild.PointP1;
-      Vector3 max = planChild.PointP2;
+      Vector3 min = planChild.Corner1;
+      Vector3 max = planChild.Corner2;
       // Abs keeps the size positive whichever way the corners lie. Example: P1 (0,0), P2 (40,30)
       // gives width 40, height 30 and start centre (20,15).
       this.width = Util.Abs(max.x - min.x);
@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       }
 
       // allow snapping of foils:
-      this.adjustAtObjectFlags = SnapOnObjectFlags.PolygonPoint;
+      this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
     }
     #endregion
 
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       this.document.MoveObject(this.planChild, currentPoint - lastPoint, true);
 
       // The moved frame becomes the active plan child of its map.
-      this.planChild.ViewMap.ActivePlanChild = this.planChild;
+      this.planChild.PlanViewMap.ActivePlanChild = this.planChild;
 
       return Result.Done;
     }

@@ -43,6 +43,34 @@ namespace Torvolio.CyMath.Collections
       return this.Count - 1;
     }
 
+    /// <summary>
+    /// The parts of all dissections as closed polygons: the polygons still to be cut, then the
+    /// rectangles, trapezoids and triangles of each dissection.
+    /// </summary>
+    public Poly3List CreatePolygons()
+    {
+      Poly3List result = new Poly3List();
+      foreach (DissectionResult3 dissection in this)
+      {
+        foreach (Poly3 poly in dissection.Polygons)
+          result.Add(poly);
+        foreach (Rect3 rect in dissection.Rectangles)
+          result.Add(rect.CreatePolygon());
+        foreach (Trapezoid3 trapezoid in dissection.Trapezoids)
+        {
+          Poly3 poly = new Poly3(4, true);
+          poly.Points.Add(new Vector3(trapezoid.p1));
+          poly.Points.Add(new Vector3(trapezoid.p2));
+          poly.Points.Add(new Vector3(trapezoid.p3));
+          poly.Points.Add(new Vector3(trapezoid.p4));
+          result.Add(poly);
+        }
+        foreach (Triangle3 triangle in dissection.Triangles)
+          result.Add(triangle.CreatePolygon());
+      }
+      return result;
+    }
+
     #endregion // METHODS
   }
 }

@@ -339,7 +339,8 @@ namespace Infragistics.Win.UltraWinToolbars
             }
         }
 
-        /// <summary>Removes the shown strips; controls hosted by container tools are kept alive for the next strips.</summary>
+        /// <summary>Removes the shown strips; controls hosted by container tools are kept alive for the next strips, the
+        /// controls of the strips' own items (combo and text boxes) are disposed with them.</summary>
         internal void ClearStrips()
         {
             var old = new List<ToolStrip>();
@@ -347,9 +348,15 @@ namespace Infragistics.Win.UltraWinToolbars
             Controls.Clear();
             foreach (ToolStrip strip in old)
             {
-                foreach (ToolStripItem item in strip.Items) ToolBase.Forget(item);
+                var hosts = new List<ToolStripItem>();
+                foreach (ToolStripItem item in strip.Items)
+                {
+                    ToolBase.Forget(item);
+                    if (item is ToolStripControlHost && item.GetType() != typeof(ToolStripControlHost)) hosts.Add(item);
+                }
                 strip.Items.Clear();
                 strip.Dispose();
+                foreach (ToolStripItem host in hosts) host.Dispose();
             }
         }
 

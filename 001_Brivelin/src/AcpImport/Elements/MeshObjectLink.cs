@@ -6,7 +6,7 @@ namespace AcpImport.Elements
 {
 	#region MeshObjectLink
 
-	internal class MeshObjectLink : ImportableNode
+	internal class MeshObjectLink : IObjectData
 	{
 		#region fields
 		private readonly ImportContext importData;
@@ -36,11 +36,11 @@ namespace AcpImport.Elements
 
 			// Mesh files are shared: an already registered file reuses its index, otherwise a new
 			// entry is appended and its index is Count before the add.
-			meshID = data.GetMeshObjectIndex(meshFile);
+			meshID = data.FindMeshObjectIndex(meshFile);
 			if (meshID < 0)
 			{
 				meshID = data.MeshObjects.Count;
-				data.MeshObjects.Add(new MeshObject(meshFile));
+				data.MeshObjects.Add(new ObjectItem(meshFile));
 			}
 		}
 
@@ -63,7 +63,7 @@ namespace AcpImport.Elements
 		#endregion
 
 		#region properties
-		public MeshObject MeshObjectInfo
+		public ObjectItem MeshObjectInfo
 		{
 			get 
 			{

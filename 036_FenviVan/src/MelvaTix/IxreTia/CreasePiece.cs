@@ -16,13 +16,13 @@ namespace FenviVan.MelvaTix.IxreTia
     /// </summary>
     class CreasePiece
     {
-        public SectionPair mParent;
+        public ab.SectionPair mParent;
         public PlanePN mPlane;
         public RayXYZ mBaseAxis;
         public RayXYZArray mRafters1 = new RayXYZArray();
         public RayXYZArray mRafters2 = new RayXYZArray();
 
-        public CreasePiece(SectionPair parent, Vector3 planePoint, Vector3 planeDir)
+        public CreasePiece(ab.SectionPair parent, Vector3 planePoint, Vector3 planeDir)
         {
             mParent = parent;
             mPlane = new PlanePN(planePoint, planeDir);

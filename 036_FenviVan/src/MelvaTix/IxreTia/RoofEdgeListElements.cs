@@ -12,6 +12,7 @@ namespace FenviVan.MelvaTix.IxreTia
     using Torvolio.CyRoof;
     using System.Collections;
     using System.Collections.Generic;
+    using ResourceHelper = FenviVan.MelvaTix.ResourceHelper;
 
     public class RoofEdgeListElements
     {

@@ -19,6 +19,7 @@ namespace FenviVan.MelvaTix.IxreTia
     using Torvolio.PrilaZo;
     using GeoTools;
     using Elements.Roof;
+    using ResourceHelper = FenviVan.MelvaTix.ResourceHelper;
 
     public partial class RoofStaticalStructure
     {
@@ -36,7 +37,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     // The name says begin, but this holds the purlin's end point and is matched
                     // against the jointed axis origin.
                     var purlinBegin = purlin.End;
-                    var axle = purlin.Tag as JointedAxle;
+                    var axle = purlin.Tag as ab.PurlinInfo;
                     var zChanged = false;
                     var rectEdge = axle.jointedAxisBegin;
                     if (rectEdge != null)
@@ -46,7 +47,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         // among all purlins.
                         if (purlin.Org.GetDistanceTo(rectEdge.End) > 0.001) // 允许测地误差存在。
                         {
-                            rectEdge = FindJointedAxisOnCrease(2, 0.001, purlin.Org, purlin, purlins);
+                            rectEdge = FindAxisNearPoint(2, 0.001, purlin.Org, purlin, purlins);
                         }
 
                         if (rectEdge != null && purlin.Org.GetDistanceTo(rectEdge.End) < 0.001)
@@ -60,11 +61,11 @@ namespace FenviVan.MelvaTix.IxreTia
                             {
                                 if (res.z > 0.001)
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.eBack, purlin, 0, rectEdge, ref zChanged);
+                                    PlaceSawOnPage(eRefPageTyp.eBack, purlin, 0, rectEdge, ref zChanged);
                                 }
                                 else
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.eFront, purlin, 0, rectEdge, ref zChanged);
+                                    PlaceSawOnPage(eRefPageTyp.eFront, purlin, 0, rectEdge, ref zChanged);
                                 }
                             }
                         }
@@ -76,7 +77,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         // of the jointed axis.
                         if (purlinBegin.GetDistanceTo(rectEdge.Org) > 0.001) // 允许测地误差存在。
                         {
-                            rectEdge = FindJointedAxisOnCrease(1, 0.001, purlinBegin, purlin, purlins);
+                            rectEdge = FindAxisNearPoint(1, 0.001, purlinBegin, purlin, purlins);
                         }
 
                         if (rectEdge != null && purlinBegin.GetDistanceTo(rectEdge.Org) < 0.001)
@@ -86,11 +87,11 @@ namespace FenviVan.MelvaTix.IxreTia
                             {
                                 if (res.z > 0.001)
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.eFront, purlin, 1, rectEdge, ref zChanged);
+                                    PlaceSawOnPage(eRefPageTyp.eFront, purlin, 1, rectEdge, ref zChanged);
                                 }
                                 else
                                 {
-                                    SplitAxleOnCrease(eRefPageTyp.eBack, purlin, 1, rectEdge, ref zChanged);
+                                    PlaceSawOnPage(eRefPageTyp.eBack, purlin, 1, rectEdge, ref zChanged);
                                 }
                             }
                         }
@@ -120,19 +121,19 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (RayXYZ purlin in purlins.Rays)
                 {
                     var zChanged = false;
-                    var axle = purlin.Tag as JointedAxle;
-                    var edge = axle.tag as WallAxle.AxisEdgeRefs;
+                    var axle = purlin.Tag as ab.PurlinInfo;
+                    var edge = axle.tag as CreasePieceRef;
                     if (edge != null && axle.nodeElementRef != null)
                     {
                         // Only roof border edges trim here; crease edges are handled by
                         // TrimRafterEndsInCrease.
                         if (edge.mEdgeOnBegin != null && edge.mEdgeOnBegin.Info.TypeID == (int) eCyRoofEdgeType.BORDER)
                         {
-                            SplitAxleOnPurlin(purlin, 0, edge.mEdgeOnBegin, ref zChanged);
+                            PlaceSawOnEdge(purlin, 0, edge.mEdgeOnBegin, ref zChanged);
                         }
                         if (edge.mEdgeOnEnd != null && edge.mEdgeOnEnd.Info.TypeID == (int) eCyRoofEdgeType.BORDER)
                         {
-                            SplitAxleOnPurlin(purlin, 1, edge.mEdgeOnEnd, ref zChanged);
+                            PlaceSawOnEdge(purlin, 1, edge.mEdgeOnEnd, ref zChanged);
                         }
 
                         if (zChanged)
@@ -305,7 +306,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (RayXYZ purlin in purlins.Rays)
                 {
                     var beamAxis = purlin.Clone() as RayXYZ;
-                    var axle = purlin.Tag as WallAxle;
+                    var axle = purlin.Tag as ab.RafterBeamInfo;
                     var width = axle.parentBeam.CrossSectionWidth;
                     var height = axle.parentBeam.CrossSectionHeight;
                     PlanePN projPlane = null;
@@ -372,7 +373,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             try
             {
-                var axle = purlin.Tag as WallAxle;
+                var axle = purlin.Tag as ab.RafterBeamInfo;
                 if (axle == null)
                     return false;
                 RayXYZArray collins = axle.parentSurface.Crease.GetEdges(false);
@@ -475,7 +476,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                 foreach (RayXYZ purlin in purlins.Rays)
                 {
-                    var axle = purlin.Tag as WallAxle;
+                    var axle = purlin.Tag as ab.RafterBeamInfo;
                     var width = axle.parentBeam.CrossSectionWidth;
                     var height = axle.parentBeam.CrossSectionHeight;
                     PlanePN projPlane = new PlanePN(purlin.Org, Vector3.Normalize(new Vector3(-purlin.Dir.y, purlin.Dir.x, 0)));
@@ -530,7 +531,7 @@ namespace FenviVan.MelvaTix.IxreTia
                                 // steps see the trimmed axis.
                                 purlin.Org.CopyValuesFrom(start);
                                 purlin.Dir.CopyValuesFrom(end - start);
-                                axle.axisEdgeRefs = new WallAxle.AxisEdgeRefs(cx, cy);
+                                axle.axisEdgeRefs = new CreasePieceRef(cx, cy);
                                 axle.ncNode = node;
                                 node.Tag = purlin;
                             }
@@ -549,7 +550,7 @@ namespace FenviVan.MelvaTix.IxreTia
                                                                double height, double victHei)
         {
             RayXYZ axis = null;
-            WallAxle.AxisEdgeRefs wallAxis = null;
+            CreasePieceRef wallAxis = null;
             PlanePN planeAdj = projPlane.Clone() as PlanePN;
             planeAdj.Point.z += victHei; //normal upward
             PlanePN planeAdj2 = null;
@@ -560,7 +561,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             foreach (NcNode axleNode in nodes)
             {
-                if (!WallAxle.AxisEdgeRefs.FromNode(axleNode, out axis, out wallAxis))
+                if (!CreasePieceRef.FromNode(axleNode, out axis, out wallAxis))
                     continue;
 
                 Vector3 pt = null;
@@ -695,8 +696,8 @@ namespace FenviVan.MelvaTix.IxreTia
 
                         var paraSaw = saw2D0 as CncSaws.ParaBaseSaw;
                         if (paraSaw == null) continue;
-                        var parentBeam = (wallLoc.Tag as WallAxle).parentBeam;
-                        var otherParentBeam = (joinRay.Tag as WallAxle).parentBeam;
+                        var parentBeam = (wallLoc.Tag as ab.RafterBeamInfo).parentBeam;
+                        var otherParentBeam = (joinRay.Tag as ab.RafterBeamInfo).parentBeam;
 
                         var ridgeArgs = new ParaRidgeLap();
                         // The lap sits at the trim saw's local x position, so it lands where the

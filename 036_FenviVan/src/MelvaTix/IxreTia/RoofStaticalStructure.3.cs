@@ -55,7 +55,7 @@ namespace FenviVan.MelvaTix.IxreTia
                case 1:
                   {
                   RayXYZ ray = null;
-                  AxisEdgeRef axis = null;
+                  CreasePieceRef axis = null;
                   Vector3 xAxis = null, yAxis = null, zAxis = null;
                   double cutorg = 0.0;
                   if (a.GetRafterHeadPlaneDirs(out xAxis , out zAxis , out yAxis))
@@ -68,7 +68,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                      foreach (NcNode node in c)
                         {
-                        if (AxisEdgeRef.FromNode(node , out ray , out axis))
+                        if (CreasePieceRef.FromNode(node , out ray , out axis))
                            {
                            Vector3 pointOnSawPlane = null;
                            Vector3 pointOnMasterPlane = null;
@@ -182,7 +182,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   PlanePN neighbourPlane = new PlanePN(neighbour.Points[0].Clone() as Vector3 ,
                                                                    neighbour.GetPolygonPlane().Normal , null);
 
-                  CutBeamsAtEdge(b , c , neighbourPlane , null , zPos , d);
+                  _Place_Saws_With_Normal_Height_On_Purlins(b , c , neighbourPlane , null , zPos , d);
                   } break;
 
                // hip edge
@@ -199,11 +199,11 @@ namespace FenviVan.MelvaTix.IxreTia
                      PlanePN p = new PlanePN(new Vector3((Vector3) b) ,
                                              Vector3.Normalize(new Vector3(-dir.y , dir.x , 0.0)));
 
-                     CutBeamsAtEdge(b , c , p , null , ridgeCutProjection , d);
+                     _Place_Saws_With_Normal_Height_On_Purlins(b , c , p , null , ridgeCutProjection , d);
                      }
                   else if (a.RafterRidgeType == eRafterRidgeType.eLapJoint)
                      {
-                     CutAlignedHipBeamsAtEdge(a , b , c , d);
+                     _Place_Saws_With_PitchAngle_On_Purlins(a , b , c , d);
                      }
                   }
                   break;
@@ -214,7 +214,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   Vector3 dir = new Vector3(b.P2 - (Vector3) b);
                   PlanePN p = new PlanePN(new Vector3((Vector3) b) , Vector3.Normalize(new Vector3(-dir.y , dir.x , 0.0)));
 
-                  CutBeamsAtEdge(b , c , p , null , 0 , d);
+                  _Place_Saws_With_Normal_Height_On_Purlins(b , c , p , null , 0 , d);
                   }
                   break;
 
@@ -225,7 +225,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   {
                   // Edge types 6 to 9 are cut against the node found on the edge, when there is
                   // one; otherwise they fall back to the vertical plane through the edge.
-                  NcNode parent = FindNodeOnParties(b);
+                  NcNode parent = GetPitchFacedEdge(b);
 
                   if (parent != null)
                      {
@@ -238,7 +238,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         case 10021:
                            {
                            // For node type 10021 the cut plane is the top face of its bottom page.
-                           uint currentpage = NcPage.GetBottomPage(parent);
+                           uint currentpage = (uint) NcPage.GetBottomPage(parent);
                            NcPage pageX = new NcPage(parent , NcPage.Page((int) currentpage) , false);
                            p = pageX.GetPlaneXY(pageX.sizeZ);
                            }
@@ -288,14 +288,14 @@ namespace FenviVan.MelvaTix.IxreTia
                         // zero level, so the level is subtracted before cutting.
                         p.Point.z -= roof.GetLevelZ();
 
-                        CutBeamsAtEdge(b , c , p , null , 0.0 , d);
+                        _Place_Saws_With_Normal_Height_On_Purlins(b , c , p , null , 0.0 , d);
                         }
                      }
                   else
                      {
                      Vector3 dir = new Vector3(b.P2 - (Vector3) b);
                      PlanePN p = new PlanePN(new Vector3((Vector3) b) , Vector3.Normalize(new Vector3(-dir.y , dir.x , 0.0)));
-                     CutBeamsAtEdge(b , c , p , null , 0 , d);
+                     _Place_Saws_With_Normal_Height_On_Purlins(b , c , p , null , 0 , d);
                      }
                   } break;
 
@@ -311,7 +311,7 @@ namespace FenviVan.MelvaTix.IxreTia
                      {
                      PlanePN p = new PlanePN(new Vector3((Vector3) b) , dir);
 
-                     CutBeamsAtEdge(b , c , p , null , 0.0 , d);
+                     _Place_Saws_With_Normal_Height_On_Purlins(b , c , p , null , 0.0 , d);
                      }
                   } break;
 
@@ -322,7 +322,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   PlanePN p = new PlanePN(new Vector3((Vector3) b) ,
                                           Vector3.Normalize(new Vector3(-dir.y , dir.x , 0.0)));
 
-                  CutBeamsAtEdge(b , c , p , null , 0 , d);
+                  _Place_Saws_With_Normal_Height_On_Purlins(b , c , p , null , 0 , d);
                   } break;
                }
 
@@ -487,7 +487,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
          foreach (RayXYZ r in surfacez.Rays)
             {
-            if ((BatiAxisOverlaps(r , norayz) == null) && (BatiAxisOverlaps(r , relevantrays) == null))
+            if ((FindJointedAxisOnCrease(r , norayz) == null) && (FindJointedAxisOnCrease(r , relevantrays) == null))
                {
                bool isSameBeam = false;
 
@@ -537,7 +537,7 @@ namespace FenviVan.MelvaTix.IxreTia
             bool withDoubleRoof = false;
             // Dormer creases never get the double roof cut even when the crease data asks for one.
             if (creaseElement.CreaseProperties.Data.WithDoubleRoof &&
-                (!(creaseElement is FenviVan.MelvaTix.Elements.Roof.BaseDormerCrease)))
+                (creaseElement.FindParent(typeof(FenviVan.MelvaTix.Elements.Roof.BaseDormerShape)) == null))
                {
                withDoubleRoof = true;
                }
@@ -564,7 +564,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                foreach (RayXYZ raw in rafterAxes.Rays)
                   {
-                  AxisEdgeRef ax = AxisEdgeRef.FromAxis(raw);
+                  CreasePieceRef ax = CreasePieceRef.FromAxis(raw);
                   if (ax != null)
                      {
                      if (((Vector3) roofEdge == (Vector3) ax.mEdgeOnBegin) ||
@@ -655,7 +655,7 @@ namespace FenviVan.MelvaTix.IxreTia
                      {
                      foreach (RayXYZ denyRay in rays.Rays)
                         {
-                        if (BatiAxisOverlaps(denyRay , c , true , 0.005) == null)
+                        if (FindJointedAxisOnPurlin(denyRay , c , true , 0.005) == null)
                            {
                            RayXYZ newRay = RayXYZ.TransCoordinates(denyRay , m);
                            ab.RafterBeamInfo oldAxisData = denyRay.Tag as ab.RafterBeamInfo;
@@ -698,7 +698,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                      if ((edge1 != ((Vector3) null)) || (edge2 != ((Vector3) null)))
                         {
-                        (denyRay.Tag as ab.RafterBeamInfo).axisEdgeRefs = new AxisEdgeRef(edge1 , edge2);
+                        (denyRay.Tag as ab.RafterBeamInfo).axisEdgeRefs = new CreasePieceRef(edge1 , edge2);
                         }
                      }
                   }
@@ -844,7 +844,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
             foreach (RayXYZ r in norayz.Rays)
                {
-               if ((BatiAxisOverlaps(r , relevantrays) == null) && (BatiAxisOverlaps(r , surfacez , true , 0.005) == null))
+               if ((FindJointedAxisOnCrease(r , relevantrays) == null) && (FindJointedAxisOnPurlin(r , surfacez , true , 0.005) == null))
                   {
                   relevantrays.Add(r);
                   }

@@ -121,7 +121,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     BeamRafter beamRafter = (BeamRafter)bo;
 
-                    J j = new J();
+                    ab.RafterBeamInfo j = new ab.RafterBeamInfo();
                     j.parentBeam = beamRafter;
 
                     Matrix34 matChild = beamRafter.Bough.ComputeGlobalMatrix();
@@ -197,7 +197,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     double dz = r.roof.GetLevelZ();
                     foreach (RayXYZ rayXYZ in newRaftersLocations.Rays)
                     {
-                        J j = rayXYZ.Tag as J;
+                        ab.RafterBeamInfo j = rayXYZ.Tag as ab.RafterBeamInfo;
 
                         // Positions came back relative to the roof level, so the node and the ray
                         // origin are both raised by that level to return to global height.
@@ -223,11 +223,11 @@ namespace FenviVan.MelvaTix.IxreTia
         }
 
 
-        internal I GetSectionGroups()
+        internal ab.SectionPairCollection GetSectionGroups()
         {
             try
             {
-                I arrays = new I();
+                ab.SectionPairCollection arrays = new ab.SectionPairCollection();
                 BaseObjectCollList list = this.roof.FindChildren(typeof(BaseRoofSection), true);
                 foreach (BaseRoofSection section in list)
                 {
@@ -237,14 +237,14 @@ namespace FenviVan.MelvaTix.IxreTia
                         // Each pair of opposite sections is stored once. When the pair already
                         // exists, a third section becomes an extension, but only for extended
                         // groups and only if it is not already the stored second section.
-                        h existing = arrays.IsExistObjWithSameSection(section, opposideSection);
+                        ab.SectionPair existing = arrays.IsExistObjWithSameSection(section, opposideSection);
                         if (existing == null)
                         {
                             arrays.Add(section, opposideSection);
                         }
                         else
                         {
-                            i extended = existing as i;
+                            ab.ExtendedSectionPair extended = existing as ab.ExtendedSectionPair;
                             if ((extended != null) && !section.Equals(extended.mSec2))
                             {
                                 extended.AddExtSection(section);
@@ -258,7 +258,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     if (singleSection.OpposideSection == null)
                     {
-                        arrays.Add(new H(singleSection));
+                        arrays.Add(new ab.SingleSectionPair(singleSection));
                     }
                 }
                 return arrays;
@@ -274,7 +274,7 @@ namespace FenviVan.MelvaTix.IxreTia
         /// Only applies when a purlin on the rafter's crease sits at the tie piece support height,
         /// within 1 mm. Otherwise the plane is left unchanged.
         /// </summary>
-        private void AdjustPlaneToPurlin(bool isBetween, J rafter, TiePiece tiePiece, RayXYZ axis, ref PlanePN plane)
+        private void AdjustPlaneToPurlin(bool isBetween, ab.RafterBeamInfo rafter, TiePiece tiePiece, RayXYZ axis, ref PlanePN plane)
         {
             try
             {
@@ -315,7 +315,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
         }
 
-        private void AddTiePieceRays(E area, TiePiece tiePiece, ref RayXYZArray rays)
+        private void AddTiePieceRays(CreasePiece area, TiePiece tiePiece, ref RayXYZArray rays)
         {
             try
             {
@@ -362,8 +362,8 @@ namespace FenviVan.MelvaTix.IxreTia
 
                 if (tiePiece.Location == eTiePieceLocation.eBetween)
                 {
-                    J rd1 = pn.Tag as J;
-                    J rd2 = pn2.Tag as J;
+                    ab.RafterBeamInfo rd1 = pn.Tag as ab.RafterBeamInfo;
+                    ab.RafterBeamInfo rd2 = pn2.Tag as ab.RafterBeamInfo;
 
                     AdjustPlaneToPurlin(true, rd1, tiePiece, rXYZ, ref pn);
                     AdjustPlaneToPurlin(true, rd2, tiePiece, rXYZ, ref pn2);
@@ -373,10 +373,10 @@ namespace FenviVan.MelvaTix.IxreTia
                 Vector3 pp2 = rXYZ.InterSection(pn2);
                 
                
-                J mRafter = pn.Tag as J;
+                ab.RafterBeamInfo mRafter = pn.Tag as ab.RafterBeamInfo;
                 if (mRafter == null)
                 {
-                    mRafter = pn2.Tag as J;
+                    mRafter = pn2.Tag as ab.RafterBeamInfo;
                 }
                 if (mRafter != null)
                 {
@@ -414,13 +414,13 @@ namespace FenviVan.MelvaTix.IxreTia
                         switch (tiePiece.Alignment)
                         {
                             case eTiePieceAlignment.eMiddle:
-                                rXYZ.Tag = new K(tiePiece, pn, pn2);
+                                rXYZ.Tag = new ab.TiePieceInfo(tiePiece, pn, pn2);
                                 rays.Add(rXYZ);
                                 break;
 
                             case eTiePieceAlignment.eLeft:
                                 rXYZ.Org += area.mPlane.Normal * width;
-                                rXYZ.Tag = new K(tiePiece, pn, pn2);
+                                rXYZ.Tag = new ab.TiePieceInfo(tiePiece, pn, pn2);
                                 rays.Add(rXYZ);
                                 break;
 
@@ -431,8 +431,8 @@ namespace FenviVan.MelvaTix.IxreTia
                                     RayXYZ rXYZ3 = new RayXYZ(rXYZ);
                                     rXYZ3.Org += area.mPlane.Normal * width;
                                     rXYZ.Org -= area.mPlane.Normal * width;
-                                    K k1 = new K(tiePiece, pn, pn2);
-                                    K k2 = new K(tiePiece, pn, pn2);
+                                    ab.TiePieceInfo k1 = new ab.TiePieceInfo(tiePiece, pn, pn2);
+                                    ab.TiePieceInfo k2 = new ab.TiePieceInfo(tiePiece, pn, pn2);
                                     rXYZ.Tag = k1;
                                     rays.Add(rXYZ);
                                     rXYZ3.Tag = k2;
@@ -444,7 +444,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                             default:
                                 rXYZ.Org -= area.mPlane.Normal * width;
-                                rXYZ.Tag = new K(tiePiece, pn, pn2);
+                                rXYZ.Tag = new ab.TiePieceInfo(tiePiece, pn, pn2);
                                 rays.Add(rXYZ);
                                 break;
                         }
@@ -546,7 +546,7 @@ namespace FenviVan.MelvaTix.IxreTia
             try
             {
                 Matrix34 inverse = Matrix34.Invert(matrix);
-                G tag = hole.Tag as G;
+                ChimneyReplacementTag tag = hole.Tag as ChimneyReplacementTag;
                 TimberReplacementProperties replacement = null;
                 foreach (BaseProperties prop in tag.chimney.Properties)
                 {
@@ -677,7 +677,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 // that case no node is produced.
                 if (!replacement.GeometricManuelTop && this.IsTrimmerRegenerable(topJoint))
                 {
-                    topNode = this.bei(jstString, root, rXYZ1, trimmerSize, 10023);
+                    topNode = this.MakeNcNode(jstString, root, rXYZ1, trimmerSize, 10023);
                     if (topNode != null)
                     {
                         this.AddTrimmerAttributes(topNode, layer, "Top");
@@ -689,7 +689,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
                 if (!replacement.GeometricManuelBtm && this.IsTrimmerRegenerable(bottomJoint))
                 {
-                    bottomNode = this.bei(jstString, root, rXYZ2, trimmerSize, 10023);
+                    bottomNode = this.MakeNcNode(jstString, root, rXYZ2, trimmerSize, 10023);
                     if (bottomNode != null)
                     {
                         this.AddTrimmerAttributes(bottomNode, layer, "Btm");
@@ -701,7 +701,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
                 if (!replacement.GeometricManuelLft && this.IsTrimmerRegenerable(leftJoint))
                 {
-                    leftNode = this.bei(packingString, root, rXYZ3, packingSize, 10022);
+                    leftNode = this.MakeNcNode(packingString, root, rXYZ3, packingSize, 10022);
                     if (leftNode != null)
                     {
                         this.AddTrimmerAttributes(leftNode, layer, "Lft");
@@ -713,7 +713,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
                 if (!replacement.GeometricManuelRgt && this.IsTrimmerRegenerable(rightJoint))
                 {
-                    rightNode = this.bei(packingString, root, rXYZ4, packingSize, 10022);
+                    rightNode = this.MakeNcNode(packingString, root, rXYZ4, packingSize, 10022);
                     if (rightNode != null)
                     {
                         this.AddTrimmerAttributes(rightNode, layer, "Rgt");
@@ -785,7 +785,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
         }
 
-        private void SplitTiePiecesAtChimneys(h group, ref RayXYZArray tiePieces, ref RayXYZArray trimmers)
+        private void SplitTiePiecesAtChimneys(ab.SectionPair group, ref RayXYZArray tiePieces, ref RayXYZArray trimmers)
         {
             Poly3List chimneyReplacementHoles = group.GetChimneyReplacementHoles();
             // Tie pieces are grouped by template, one list per layer, so each layer is cut at its
@@ -796,7 +796,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 TiePieceCollection ties = new TiePieceCollection();
                 foreach (RayXYZ ray in tiePieces.Rays)
                 {
-                    K tieInfo = ray.Tag as K;
+                    ab.TiePieceInfo tieInfo = ray.Tag as ab.TiePieceInfo;
                     if (tieInfo != null)
                     {
                         int index = ties.IndexOf(tieInfo.tiePieceTemplate);

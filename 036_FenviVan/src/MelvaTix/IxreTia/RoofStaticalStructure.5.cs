@@ -45,7 +45,7 @@ namespace FenviVan.MelvaTix.IxreTia
         /// </summary>
         private void TiePieceRuleOutPartOnCrease( bool isUpwardTiePiece,
                                                   Poly3List crs, 
-                                                  CacheTiePieceData2 cache2, 
+                                                  ab.SectionPair cache2, 
                                                   double levelZ, 
                                                   int creaseIndex, 
                                                   RayXYZArray lineArray, 
@@ -218,7 +218,7 @@ namespace FenviVan.MelvaTix.IxreTia
             trimmerAxList = new RayXYZArray();
             try
             {
-                foreach ( CacheTiePieceData2 cache2 in GetValidTiePieceData())
+                foreach ( ab.SectionPair cache2 in GetSectionGroups())
                 {
                     bool isUpwardTiePiece = false;
                     // Only sections whose parent is a wall dormer produce upward tie pieces.
@@ -228,7 +228,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         isUpwardTiePiece = true;
                     }
 
-                    IList<TiePieceProvider> tiePieceListPairs = cache2.CreateRafterPairs();
+                    CreasePieceArray tiePieceListPairs = cache2.CreateRafterPairs();
                     if ( tiePieceListPairs == null)
                         continue;
 
@@ -237,7 +237,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     // types are skipped.
                     if ( baseSection != null)
                     {
-                        CacheTiePieceData2Crease cache2Crease = cache2 as CacheTiePieceData2Crease;
+                        ab.ExtendedSectionPair cache2Crease = cache2 as ab.ExtendedSectionPair;
                         if ( cache2Crease == null)
                             continue;
 
@@ -261,11 +261,11 @@ namespace FenviVan.MelvaTix.IxreTia
                     }
 
                     RayXYZArray localTiePieceAxList = new RayXYZArray();
-                    foreach ( TiePieceProvider pair in tiePieceListPairs)
+                    foreach ( CreasePiece pair in tiePieceListPairs)
                     {
                         foreach ( TiePiece tp in pair.GetTiePieceTemplates())
                         {
-                            TiePiecesCreateAxisArray( pair, tp, ref localTiePieceAxList);
+                            AddTiePieceRays( pair, tp, ref localTiePieceAxList);
                         }
                     }
 
@@ -582,9 +582,9 @@ namespace FenviVan.MelvaTix.IxreTia
                             beam.CopyMaterialFrom( mat);
 
                             // index auf template
-                            CutData cutData = cache.cutInfo.mPlane1.Tag as CutData;
+                            ab.RafterBeamInfo cutData = cache.cutInfo.mPlane1.Tag as ab.RafterBeamInfo;
                             if ( cutData == null)
-                                cutData = cache.cutInfo.mPlane2.Tag as CutData;
+                                cutData = cache.cutInfo.mPlane2.Tag as ab.RafterBeamInfo;
                             
                             if ( cutData != null)
                             {
@@ -673,7 +673,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     RayXYZArray thisTrimmerAxArray = new RayXYZArray();
                     foreach ( RayXYZ axis in trimmerAxArray.Rays)
                     {
-                        CacheTrimmerJoistsData cache = axis.Tag as CacheTrimmerJoistsData;
+                        ab.TrimmerInfo cache = axis.Tag as ab.TrimmerInfo;
                         if ( cache != null && cache.parentCrease.Equals( crease))
                         {
                             thisTrimmerAxArray.Add( axis);

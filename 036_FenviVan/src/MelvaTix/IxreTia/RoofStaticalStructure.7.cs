@@ -451,7 +451,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             for (int index = 0; index < RV_RVVTB.Count; index++)
             {
-                JoistEndData joistEndData = RV_RVVTB.Item(index).Tag as JoistEndData;
+                ab.TrimmerInfo joistEndData = RV_RVVTB.Item(index).Tag as ab.TrimmerInfo;
                 if (joistEndData.existTrimmerEle != null)
                 {
                     BeamTrimmerJoint beamTrimmerJoin = joistEndData.existTrimmerEle;
@@ -481,7 +481,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             for (int index = 0; index < Trimmed_Matched_ClippedRays.Count; index++)
             {
-                JoistEndData joistEndData = (Trimmed_Matched_ClippedRays.Item(index).Tag as JoistEndData);
+                ab.TrimmerInfo joistEndData = (Trimmed_Matched_ClippedRays.Item(index).Tag as ab.TrimmerInfo);
                 if (index < trimmerBoardList.Count)
                 {
                     BeamTrimmerJoint trimmer = trimmerBoardList[index] as BeamTrimmerJoint;

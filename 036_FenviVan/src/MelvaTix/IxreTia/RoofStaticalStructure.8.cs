@@ -152,7 +152,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (RayXYZ axis in selectedAxis.Rays)
                 {
                     Vector3List interPoints = new Vector3List();
-                    AxisEdgeReferences axisInfo = null;
+                    CreasePieceRef axisInfo = null;
 
 
                     foreach (RayXYZ edge in SurfaceEdges.Rays)
@@ -171,12 +171,12 @@ namespace FenviVan.MelvaTix.IxreTia
                         if (new Poly2(((interPoints[0].Tag as RayXYZ).Tag as CyRoofEdge).Info.ParentSurface, AxisType.XZ).IsPointInside(new Vector2(axis.Org), true, false))
                         {
                             CyRoofEdge cyRoofEdge = (interPoints[0].Tag as RayXYZ).Tag as CyRoofEdge;
-                            axisInfo = new AxisEdgeReferences(null, cyRoofEdge.Info.CrossReference);
+                            axisInfo = new CreasePieceRef(null, cyRoofEdge.Info.CrossReference);
                             newAxis = new RayXYZ(axis.Org, interPoints[0]);
                         }
                         else
                         {
-                            axisInfo = new AxisEdgeReferences(((interPoints[0].Tag as RayXYZ).Tag as CyRoofEdge).Info.CrossReference, null);
+                            axisInfo = new CreasePieceRef(((interPoints[0].Tag as RayXYZ).Tag as CyRoofEdge).Info.CrossReference, null);
                             newAxis = new RayXYZ(interPoints[0], axis.End);
                         }
 
@@ -198,7 +198,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             RayXYZ pray2 = interPoints[1].Tag as RayXYZ;
                             CyRoofEdge rEdge1 = pray1.Tag as CyRoofEdge;
                             CyRoofEdge rEdge2 = pray2.Tag as CyRoofEdge;
-                            axisInfo = new AxisEdgeReferences(rEdge1.Info.CrossReference, rEdge2.Info.CrossReference);
+                            axisInfo = new CreasePieceRef(rEdge1.Info.CrossReference, rEdge2.Info.CrossReference);
                             axis.Org.CopyValuesFrom(newAxis.Org);
                             axis.Dir.CopyValuesFrom(newAxis.Dir);
                             (axis.Tag as ab.TrimmerInfo).axisEdgeRefs = axisInfo;
@@ -235,44 +235,44 @@ namespace FenviVan.MelvaTix.IxreTia
                 NcNode replRight = null;
                 Matrix34 mtxBack = Matrix34.Invert(selectedCrease.MatrixToGlobal);
 
-                if (!prop.GeometricManuelTop && CanCreateRep(tjTop))
+                if (!prop.GeometricManuelTop && IsTrimmerRegenerable(tjTop))
                 {
-                    replTop = CreateRep(strTrim, replacementNode, axisTop, trimJoistSize, 10023);
+                    replTop = MakeNcNode(strTrim, replacementNode, axisTop, trimJoistSize, 10023);
                     if (replTop != null) { replTop.Attributes.Add(new NcAttribute("Position", "Top", false)); }
                 }
                 else if (prop.GeometricManuelTop && tjTop != null)
                 {
-                    replTop = CreateAxisReplacementStructure(mtxBack, axisTop, tjTop.Bough);
+                    replTop = ReuseManualNode(mtxBack, axisTop, tjTop.Bough);
                 }
 
-                if (!prop.GeometricManuelBtm && CanCreateRep(tjBtm))
+                if (!prop.GeometricManuelBtm && IsTrimmerRegenerable(tjBtm))
                 {
-                    replBtm = CreateRep(strTrim, replacementNode, axisBtm, trimJoistSize, 10023);
+                    replBtm = MakeNcNode(strTrim, replacementNode, axisBtm, trimJoistSize, 10023);
                     if (replBtm != null) { replBtm.Attributes.Add(new NcAttribute("Position", "Btm", false)); }
                 }
                 else if (prop.GeometricManuelBtm && tjBtm != null)
                 {
-                    replBtm = CreateAxisReplacementStructure(mtxBack, axisBtm, tjBtm.Bough);
+                    replBtm = ReuseManualNode(mtxBack, axisBtm, tjBtm.Bough);
                 }
 
-                if (!prop.GeometricManuelLft && CanCreateRep(tjLeft))
+                if (!prop.GeometricManuelLft && IsTrimmerRegenerable(tjLeft))
                 {
-                    replLeft = CreateRep(strPack, replacementNode, axisLeft, packPieceSize, 10022);
+                    replLeft = MakeNcNode(strPack, replacementNode, axisLeft, packPieceSize, 10022);
                     if (replLeft != null) { replLeft.Attributes.Add(new NcAttribute("Position", "Lft", false)); }
                 }
                 else if (prop.GeometricManuelLft && tjLeft != null)
                 {
-                    replLeft = CreateAxisReplacementStructure(mtxBack, axisLeft, tjLeft.Bough);
+                    replLeft = ReuseManualNode(mtxBack, axisLeft, tjLeft.Bough);
                 }
 
-                if (!prop.GeometricManuelRgt && CanCreateRep(tjRight))
+                if (!prop.GeometricManuelRgt && IsTrimmerRegenerable(tjRight))
                 {
-                    replRight = CreateRep(strPack, replacementNode, axisRight, packPieceSize, 10022);
+                    replRight = MakeNcNode(strPack, replacementNode, axisRight, packPieceSize, 10022);
                     if (replRight != null) { replRight.Attributes.Add(new NcAttribute("Position", "Rgt", false)); }
                 }
                 else if (prop.GeometricManuelRgt && tjRight != null)
                 {
-                    replRight = CreateAxisReplacementStructure(mtxBack, axisRight, tjRight.Bough);
+                    replRight = ReuseManualNode(mtxBack, axisRight, tjRight.Bough);
                 }
 
                 NcBaseObjCollection replAxisMembers = new NcBaseObjCollection();
@@ -305,7 +305,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             NcBaseObjCollection refReps = new NcBaseObjCollection();
                             foreach (NcNode repN in replAxisMembers)
                             {
-                                AxisTag axisInfo = ((repN as NcNode).Tag as RayXYZ).Tag as AxisTag;
+                                ab.RafterBeamInfo axisInfo = ((repN as NcNode).Tag as RayXYZ).Tag as ab.RafterBeamInfo;
                                 if (axisInfo != null && axisInfo.axisEdgeRefs != null)
                                 {
                                     if (refRoofEdge.Equals(axisInfo.axisEdgeRefs.mEdgeOnBegin) ||
@@ -494,7 +494,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     BeamRafter rafter = (BeamRafter)(io);
                     if (rafter.IsManuel(ComponentManuelFlags.removed_CNC)) { continue; }
 
-                    if (rafter.Bough.boxObject == null)
+                    if (rafter.Bough.SolidObject == null)
                     { rafter.ConstructSolidGeometry(); }
 
                     bool consturct = false;

@@ -535,7 +535,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     return false;
                 }
-                RelationOfTie relTie = rTie.Tag as RelationOfTie;
+                ab.TiePieceInfo relTie = rTie.Tag as ab.TiePieceInfo;
                 if (relTie == null)
                 {
                     return false;
@@ -553,7 +553,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     return false;
                 }
-                CutInfo cutInfo = relTie.cutInfo;
+                ClipPlanePair cutInfo = relTie.cutInfo;
                 if (cutInfo == null)
                 {
                     return false;
@@ -588,14 +588,14 @@ namespace FenviVan.MelvaTix.IxreTia
 
                 for (int iSet = 0; iSet < 2; iSet++)
                 {
-                    RelationOfRafter relation = null;
+                    ab.RafterBeamInfo relation = null;
                     if (iSet == 0 && cutInfo.mPlane1 != null)
                     {
-                        relation = cutInfo.mPlane1.Tag as RelationOfRafter;
+                        relation = cutInfo.mPlane1.Tag as ab.RafterBeamInfo;
                     }
                     if (iSet == 1 && cutInfo.mPlane2 != null)
                     {
-                        relation = cutInfo.mPlane2.Tag as RelationOfRafter;
+                        relation = cutInfo.mPlane2.Tag as ab.RafterBeamInfo;
                     }
                     if (relation == null || relation.parentBeam.IsManuel(ComponentManuelFlags.removed_CNC))
                     {
@@ -638,7 +638,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     return false;
                 }
-                RelationOfTie relTie = rTie.Tag as RelationOfTie;
+                ab.TiePieceInfo relTie = rTie.Tag as ab.TiePieceInfo;
                 if (relTie == null)
                 {
                     return false;

@@ -263,8 +263,8 @@ namespace FenviVan.MelvaTix.IxreTia
 						}
 					}
 				}
-				AxisClipping.SortVectorsByPointsRemoteNess(ref vector3List);
-				IEnumerator enumerator2 = vector3List.GetEnumerator();
+				AxisClipping.SortVerticalLineIntersections(ref vector3List);
+				Torvolio.CyMath.Collections.IVector3Enumerator enumerator2 = vector3List.GetEnumerator();
 				while (enumerator2.MoveNext())
 				{
 					Torvolio.CyMath.Vector3 vector3 = (Torvolio.CyMath.Vector3)enumerator2.Current;
@@ -730,7 +730,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				{
 					point = ray.End + ray.Dir;
 				}
-				CncSaw cncSaw = CncSaws.CNC_PlaceSaw(ncNode, point, planeXY, null, 0.0, false);
+				NcNode cncSaw = CncSaws.CNC_PlaceSaw(ncNode, point, planeXY, null, 0.0, false);
 				if (cncSaw != null)
 				{
 					marcado = true;
@@ -783,7 +783,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						return;
 					}
 				}
-				CncSaw cncSaw = CncSaws.CNC_PlaceSaw(ncNode, point, planeIn, null, 0.0, false);
+				NcNode cncSaw = CncSaws.CNC_PlaceSaw(ncNode, point, planeIn, null, 0.0, false);
 				if (cncSaw != null)
 				{
 					marcado = true;

@@ -78,7 +78,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				aBeamPlaceSettings (dp, axis, manuelFlags, w, h, left, right);
 
 				BaseBeamArea beamArea = new BaseBeamArea (roof.Document, dp, crease.CreaseMatrix);
-				rs.AddChildElement (beamArea);
+				rs.AddChildElement (beamArea, false);
 				beamArea.ConstructSolidGeometry ();
 				// Orientation is set after construction, so it does not affect the geometry built
 				// just above.
@@ -102,11 +102,11 @@ namespace FenviVan.MelvaTix.IxreTia
 				beamlist.Clear ();
 				foreach (RayXYZ ray in cutAxis.Rays)
 				{
-					RafterCutInfo bj = (ray.Tag as RafterCutInfo);
+					ab.RafterBeamInfo bj = (ray.Tag as ab.RafterBeamInfo);
 					BaseNcBeamProperties bp = new BaseNcBeamProperties (bj.parentBeam.BeamProperties, bj.ncNode);
 					BeamRafter rafter = crease.CreateRafter (roof.Document, bp);
 
-					beamArea.AddChildElement (rafter);
+					beamArea.AddChildElement (rafter, false);
 					beamlist.Add (rafter);
 					rafter.ConstructSolidGeometry ();
 					// The cut info is repointed at the new rafter, so the axes stored in
@@ -255,7 +255,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (BaseObject obj in children)
                 {
                     AECElement child = (AECElement) obj;
-                    roofSurf.RemoveChildElement(child);
+                    roofSurf.RemoveChildElement(child, false);
                 }
                 children.Clear ();
 				// Trimmer joints are removed only when they are not geometrically manual, so
@@ -263,7 +263,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				foreach (BaseObject obj in ComponentBaseUtils.FindChildrenOnlyNotGeometricManuel (roofCrease, typeof (BeamTrimmerJoint), true))
 				{
 					BeamTrimmerJoint joint = (BeamTrimmerJoint) obj;
-					roofCrease.RemoveChildElement (joint);
+					roofCrease.RemoveChildElement (joint, false);
 				}
 
 				// The children list was cleared just above, so the count is zero here and the
@@ -356,7 +356,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     // stay in the model.
                     if (!trimList.Contains (trim2))
                     {
-                        roof.RemoveChildElement (trim2);
+                        roof.RemoveChildElement (trim2, false);
                     }
                 }
 
@@ -389,7 +389,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     for (int i=0; i<children.Count; i++)
                     {
                         AECElement sc = children[i] as AECElement;
-                        firstRoofSurface.RemoveChildElement(sc);
+                        firstRoofSurface.RemoveChildElement(sc, false);
                     }
                     children.Clear();
                 }
@@ -416,7 +416,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
 
                 bb.ConstructSolidGeometry ();
-                firstRoofSurface.AddChildElement (bb);
+                firstRoofSurface.AddChildElement (bb, false);
 
                 BaseObjectCollList sheetProfilList = bb.CreateSheetProfileElements (chidePanerl);
                 if (sheetProfilList != null)
@@ -424,7 +424,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					foreach (BaseObject obj in sheetProfilList)
                     {
                         SheetBaseElement e = (SheetBaseElement)obj;
-                        bb.AddChildElement (e);
+                        bb.AddChildElement (e, false);
                         // Profiles are flagged auto-placed so later runs treat them as generated.
                         e.SetManuel (ComponentManuelFlags.roofAutoPlaced);
                         e.ConstructSolidGeometry ();
@@ -494,7 +494,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     AECElement scae = (AECElement)obj;
                     AECElement bdss = scae.Parent as AECElement;
-                    if (bdss != null) bdss.RemoveChildElement (scae);
+                    if (bdss != null) bdss.RemoveChildElement (scae, false);
                 }
 				return true;
 
@@ -566,7 +566,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     for(int i=0; i<children.Count; i++)
                     {
                         AECElement purlinArea = children[i] as AECElement;
-                        roofSurf.RemoveChildElement(purlinArea);
+                        roofSurf.RemoveChildElement(purlinArea, false);
                     }
                     children.Clear();
                 }
@@ -745,7 +745,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						AECElement child = trimList[i] as AECElement;
 						if (child != null && child.Parent is AECElement)
 						{
-							child.Parent.RemoveChildElement (child);
+							child.Parent.RemoveChildElement (child, false);
 						}
 					}
 					return true;
@@ -875,7 +875,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					// Rafters are cut after purlins and cladding exist. A linked crease part is
 					// cut too.
 					CutRafters (strt);
-					CreaseSubPart ar = strt.LinkedCrease;
+					BaseRoofCrease ar = strt.LinkedCrease;
 					if (ar != null)
 					{
 						CutRafters (ar);

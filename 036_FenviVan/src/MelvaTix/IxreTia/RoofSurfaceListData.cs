@@ -25,6 +25,7 @@ namespace FenviVan.MelvaTix.IxreTia
 	using CyMath = Torvolio.CyMath;
 
 	using FenviVan.MelvaTix.Elements.Roof;
+	using ResourceHelper = FenviVan.MelvaTix.ResourceHelper;
 
 	/// <summary>
 	/// Report data that turns each roof and its dormers into three surface lists: covering, area

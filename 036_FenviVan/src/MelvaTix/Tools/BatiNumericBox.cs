@@ -20,33 +20,33 @@ namespace FenviVan.MelvaTix.Tools
       /// Maps the base ValueType onto the add-on's own enum; any base type other than these three
       /// reads back as Nothing.
       /// </summary>
-      public eBatiNumericValueType BatiValueType
+      public eRennotraNumericValueType BatiValueType
       {
          get
          {
             switch (this.ValueType)
             {
                case NumericValueType.Common:
-                  return eBatiNumericValueType.Nothing;
+                  return eRennotraNumericValueType.Nothing;
                case NumericValueType.Angle:
-                  return eBatiNumericValueType.Angle;
+                  return eRennotraNumericValueType.Angle;
                case NumericValueType.Length:
-                  return eBatiNumericValueType.Length;
+                  return eRennotraNumericValueType.Length;
                default:
-                  return eBatiNumericValueType.Nothing;
+                  return eRennotraNumericValueType.Nothing;
             }
          }
          set
          {
             switch (value)
             {
-               case eBatiNumericValueType.Nothing:
+               case eRennotraNumericValueType.Nothing:
                   this.ValueType = NumericValueType.Common;
                   break;
-               case eBatiNumericValueType.Angle:
+               case eRennotraNumericValueType.Angle:
                   this.ValueType = NumericValueType.Angle;
                   break;
-               case eBatiNumericValueType.Length:
+               case eRennotraNumericValueType.Length:
                   this.ValueType = NumericValueType.Length;
                   break;
                // Values outside the three known ones leave ValueType unchanged.

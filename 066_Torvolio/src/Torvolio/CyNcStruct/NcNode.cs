@@ -770,6 +770,15 @@ namespace Torvolio.CyNcStruct
 		}
 
 		/// <summary>
+		/// True for a machining node that works the given end of its beam: its parameter RL is rl
+		/// (1 the start, 0 the end, as the saws set it).
+		/// </summary>
+		public bool CNC_IsCutNode(int rl)
+		{
+			return CNC_IsCutNode() && mParameter.Find("RL") != null && (int)mParameter.FindDouble("RL") == rl;
+		}
+
+		/// <summary>
 		/// Gives the beam an allowance at its start (rl 1) or end (rl 0), as long as width and
 		/// height together, so that a saw placed there shapes the whole end even where its plane
 		/// lies beyond the beam.

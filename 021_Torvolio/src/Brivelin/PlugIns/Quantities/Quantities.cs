@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.Quantities
 			// created.
 			s_DefaultProps = new QuantitiesVisualizerProperties();
 			s_DefaultProps.ReadDefaults(new CyDialogDefaultsEventArgs(s_DefaultProps, false));
-			s_DefaultProps.SetDefaultProperties();
+			s_DefaultProps.UpdateDissectionSettings();
 
 			// Handlers are attached here and never detached; Dispose does nothing.
 			CyCore.Application.DocManager.ActiveDocumentChanged += new DocumentEventHandler(OnActiveDocumentChanged);
@@ -85,10 +85,10 @@ namespace Torvolio.PlugIns.Quantities
 			ToolboxItemData tabData = new ToolboxItemData(m_Viewer, ResourceHelper.GetString("strTabName"), ResourceHelper.LoadBitmap("imgTab"));
 			CyCore.Application.MDIParent.AddToolboxItem(tabData);
 
-			PlugInMenuEntry roomBookEntryWoflV = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookWoFlV"), MenuCategories.Project_Tools, SubMenuCategories.Project_Reports, new MenuEntryEventHandler(ExportRoomBookWoflV));
+			PlugInMenuEntry roomBookEntryWoflV = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookWoFlV"), MenuCategories.Output, SubMenuCategories.OutputRoombook, new MenuEntryEventHandler(ExportRoomBookWoflV));
 			plugInHost.MenuAddEntry(roomBookEntryWoflV);
 
-			PlugInMenuEntry roomBookEntryDIN277 = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookDIN277"), MenuCategories.Project_Tools, SubMenuCategories.Project_Reports, new MenuEntryEventHandler(ExportRoomBookDIN277));
+			PlugInMenuEntry roomBookEntryDIN277 = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookDIN277"), MenuCategories.Output, SubMenuCategories.OutputRoombook, new MenuEntryEventHandler(ExportRoomBookDIN277));
 			plugInHost.MenuAddEntry(roomBookEntryDIN277);
 
 			// The help menu entry is added only when the host resolves a help file path; a null
@@ -96,11 +96,9 @@ namespace Torvolio.PlugIns.Quantities
 			m_HelpFilePath = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
 			if (m_HelpFilePath != null)
 			{
-				PlugInMenuEntry menuEntryHelp = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"), MenuCategories.User_Plugins, SubMenuCategories.User_Pulgins, new MenuEntryEventHandler(this.MenuHelpHandler));
+				PlugInMenuEntry menuEntryHelp = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"), MenuCategories.Help, SubMenuCategories.HelpPlugIn, new MenuEntryEventHandler(this.MenuHelpHandler));
 				plugInHost.MenuAddEntry(menuEntryHelp);
 			}
-
-			BaseProperties.AddedDialogPages += new AddDialogPagesEventHandler(OnAddedDialogPages);
 		}
 
 		public void Dispose()
@@ -171,7 +169,7 @@ namespace Torvolio.PlugIns.Quantities
 			{
 				// Each trial query initializes access first, so it does not depend on an earlier
 				// call having done so.
-				SevLockApi.InitializeAccess(m_AppID, TRIAL_DAYS);
+				SevLockHelper.InitializeAccess(m_AppID, TRIAL_DAYS);
 				// Not clamped: if more days were used than TRIAL_DAYS, the result goes negative.
 				// For example, 5 - 7 = -2.
 				return (TRIAL_DAYS - SevLockApi.DaysUsed());
@@ -185,7 +183,7 @@ namespace Torvolio.PlugIns.Quantities
 		{
 			get
 			{
-				SevLockApi.InitializeAccess(m_AppID, TRIAL_DAYS);
+				SevLockHelper.InitializeAccess(m_AppID, TRIAL_DAYS);
 				return (SevLockApi.HasExpired() != 0);
 			}
 		}
@@ -200,7 +198,7 @@ namespace Torvolio.PlugIns.Quantities
 			if (!System.IO.File.Exists(path))
 				return 9; //SUG_PATH
 
-			SevLockApi.InitializeAccess(m_AppID, TRIAL_DAYS);
+			SevLockHelper.InitializeAccess(m_AppID, TRIAL_DAYS);
 			return SevLockApi.ReadKeyFile(path, 0);
 		}
 
@@ -228,7 +226,7 @@ namespace Torvolio.PlugIns.Quantities
 		{
 			// Only changes to the document shown in the viewer refresh the tree. One model node is
 			// enough to trigger a single refresh, hence the break.
-			if (Object.ReferenceEquals(m_Viewer.Document, e.CancelEventArgs.Document))
+			if (Object.ReferenceEquals(m_Viewer.Document, e.Document))
 			{
 				foreach (IBaseObject curObj in e.Objects)
 				{
@@ -243,7 +241,7 @@ namespace Torvolio.PlugIns.Quantities
 
 		private void OnRemovedObjects(Document sender, RemoveObjectsEventArgs e)
 		{
-			if (Object.ReferenceEquals(m_Viewer.Document, e.CancelEventArgs.Document))
+			if (Object.ReferenceEquals(m_Viewer.Document, e.Document))
 			{
 				foreach (IBaseObject curObj in e.Objects)
 				{
@@ -256,7 +254,7 @@ namespace Torvolio.PlugIns.Quantities
 			}
 		}
 
-		private static void ExportRoomBookWoflV(IView sender)
+		private static void ExportRoomBookWoflV(IView sender, string key)
 		{
 			RoomBookWoFlVExportData exportData = null;
 			bool isNew = false;
@@ -282,7 +280,7 @@ namespace Torvolio.PlugIns.Quantities
 					{
 						foreach (BRoom room in story.Rooms)
 						{
-							exportData.m_RoomGuids.Add(room.ObjectGuid);
+							exportData.RoomGuids.Add(room.ObjectGuid);
 						}
 					}
 				}
@@ -292,9 +290,9 @@ namespace Torvolio.PlugIns.Quantities
 
 			// The exporter is created before the dialog, so it holds the same object that the
 			// dialog edits.
-			RoomBookExporter exporter = new RoomBookExporter(exportData);
-			exportData.m_NewWorksheetOnExecute = true;
-			if (exportData.ShowDialog() == DialogResult.OK)
+			RoomBookDIN277Report exporter = new RoomBookDIN277Report(exportData, true);
+			exportData.ShowDialog = true;
+			if (((CyDialogData)exportData).ShowDialog() == DialogResult.OK)
 			{
 				exporter.Write();
 			}
@@ -304,10 +302,10 @@ namespace Torvolio.PlugIns.Quantities
 			}
 			// The flag is raised only around the dialog and reset afterwards, whatever the dialog
 			// result.
-			exportData.m_NewWorksheetOnExecute = false;
+			exportData.ShowDialog = false;
 		}
 
-		private static void ExportRoomBookDIN277(IView sender)
+		private static void ExportRoomBookDIN277(IView sender, string key)
 		{
 			RoomBookDIN277ExportData exportData = null;
 			bool isNew = false;
@@ -328,7 +326,7 @@ namespace Torvolio.PlugIns.Quantities
 					{
 						foreach (BRoom room in story.Rooms)
 						{
-							exportData.m_RoomGuids.Add(room.ObjectGuid);
+							exportData.RoomGuids.Add(room.ObjectGuid);
 						}
 					}
 				}
@@ -337,9 +335,9 @@ namespace Torvolio.PlugIns.Quantities
 				isNew = true;
 			}
 
-			exportData.m_NewWorksheetOnExecute = true;
-			RoomBookExporter exporter = new RoomBookExporter(exportData);
-			if (exportData.ShowDialog() == DialogResult.OK)
+			exportData.ShowDialog = true;
+			RoomBookDIN277Report exporter = new RoomBookDIN277Report(exportData, true);
+			if (((CyDialogData)exportData).ShowDialog() == DialogResult.OK)
 			{
 				exporter.Write();
 			}
@@ -347,68 +345,13 @@ namespace Torvolio.PlugIns.Quantities
 			{
 				CyCore.Application.ActiveDocument.DataObjects.Remove(exportData);
 			}
-			exportData.m_NewWorksheetOnExecute = false;
+			exportData.ShowDialog = false;
 		}
 
-		private void MenuHelpHandler(IView sender)
+		private void MenuHelpHandler(IView sender, string key)
 		{
 			Help.ShowHelp(CyCore.Application.MDIForm, m_HelpFilePath, HelpNavigator.TableOfContents);
 		}
-
-		private static void OnAddedDialogPages(object sender, AddDialogPagesEventArgs e)
-		{
-			// Only apartment property dialogs get the extra page. The WoflV properties are
-			// attached to the apartment on first use.
-			ApartmentProperties dataObject = sender as ApartmentProperties;
-
-			if (dataObject != null)
-			{
-				BApartment parent = dataObject.Parent as BApartment;
-				if (parent != null)
-				{
-					ApartmentWoflVProperties props = parent.Properties.GetTypedObject(typeof(ApartmentWoflVProperties)) as ApartmentWoflVProperties;
-					if (props == null)
-					{
-						props = new ApartmentWoflVProperties();
-						parent.Properties.Add(props);
-					}
-
-					ApartmentWoflVPropertiesPage curPage = new ApartmentWoflVPropertiesPage();
-					curPage.ListImage = ResourceHelper.LoadBitmap("imgVisualizerPage32");
-					curPage.TreeImage = ResourceHelper.LoadBitmap("imgVisualizerPage16");
-					curPage.SetDataReference(props);
-					// The page goes under the given parent node if there is one; otherwise it goes
-					// at the top level of the container.
-					if (e.ParentPageNode != null)
-					{
-						e.ParentPageNode.PageNodes.Add(curPage);
-					}
-					else
-					{
-						e.PageContainer.PageNodes.Add(curPage);
-					}
-					// Pairs with OnFinishedDialogPages, which undoes the attach if the properties
-					// are still new when the dialog finishes.
-					curPage.FinishedDialogPage += new CyFinishDialogEventHandler(OnFinishedDialogPages);
-				}
-			}
-		}
-
-		private static void OnFinishedDialogPages(object sender, CyFinishDialogEventArgs e)
-		{
-			ApartmentWoflVProperties props = e.Data as ApartmentWoflVProperties;
-			// Properties still flagged as new after the dialog are removed again, so opening the
-			// page alone does not leave them on the apartment.
-			if (props != null && props.IsNew)
-			{
-				BApartment parent = props.Parent as BApartment;
-				if (parent != null)
-				{
-					parent.Properties.Remove(props);
-				}
-			}
-		}
-
 		#endregion
 	}
 }

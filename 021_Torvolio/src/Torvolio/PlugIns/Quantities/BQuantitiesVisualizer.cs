@@ -32,7 +32,7 @@ namespace Torvolio.PlugIns.Quantities
 
     private static readonly LineProperties vAreaLineProperties = new LineProperties(0.35f,Color.LightBlue);
     private static readonly LineProperties sectionAreaLineProperties = new LineProperties(0,Color.Black);
-    private static readonly HatchFillProperties vAreaHatchFillProperties = new HatchFillProperties(FillStyle.ByColor,AreaColor);
+    private static readonly HatchFillProperties vAreaHatchFillProperties = new HatchFillProperties(FillStyle.Solid,AreaColor);
 	
 
     public BQuantitiesVisualizer(Document doc, QuantitiesVisualizerProperties properties)
@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.Quantities
         filteredProps.CopyValuesTo(Quantities.DefaultVisualizerProperties);
         // Raising the change after the copy lets listeners of the properties refresh once the
         // applied values are also the defaults for new visualizers.
-        filteredProps.ForceRaiseChanged();
+        filteredProps.OnChanged(EventArgs.Empty);
       }
 
       UpdateLocalData();
@@ -160,7 +160,7 @@ namespace Torvolio.PlugIns.Quantities
         return;
       }
 
-      BaseObjectCollList foils = visualizerProperties.FoilList;
+      BaseObjectCollList foils = visualizerProperties.GetSelectedWallAssociateObject();
 
       foreach (QuantitiesVisibility visibility in visualizerProperties.Visibilities)
       {
@@ -232,7 +232,7 @@ namespace Torvolio.PlugIns.Quantities
                       string textToInsert;
                       // With no length unit configured, the value falls back to metres with two
                       // decimals, e.g. 3.456 becomes "3.46 m".
-                      Unit unit = Torvolio.CyCore.Application.Settings.Unit.Units[DefaultUnitType.Length];
+                      Unit unit = Torvolio.CyCore.Application.Settings.Unit.Units[(int)UnitType.Length];
                       if (unit != null)
                       {
                         textToInsert = unit.FormatValue(poly.Length, true);
@@ -304,7 +304,7 @@ namespace Torvolio.PlugIns.Quantities
                         double textHeight = 0;
 
                         string textToInsert;
-                        Unit unit = Torvolio.CyCore.Application.Settings.Unit.Units[DefaultUnitType.Area];
+                        Unit unit = Torvolio.CyCore.Application.Settings.Unit.Units[(int)UnitType.Area];
                         if (unit != null)
                         {
                           textToInsert = unit.FormatValue(poly.Area, true);
@@ -342,7 +342,7 @@ namespace Torvolio.PlugIns.Quantities
         return;
       }
 
-      BaseObjectCollList foils = visualizerProperties.FoilList;
+      BaseObjectCollList foils = visualizerProperties.GetSelectedWallAssociateObject();
 
       //create visualization-root-node
       IGroupNode root = SceneManager.CreateGroupNode();
@@ -532,7 +532,7 @@ namespace Torvolio.PlugIns.Quantities
     {
       switch (nameCase)
       {
-        case TypeNameCase.ToLower:
+        case TypeNameCase.Singular:
           return ResourceHelper.GetString("strVisualizerUndoText");
 
         default:
@@ -580,7 +580,7 @@ namespace Torvolio.PlugIns.Quantities
 
         double aH = 1;
 
-        V2DText.GetTextBoxDIN(g, font, V2DText.GetOutputText(txt, view.Document, view), ref textWidth, ref textHeight, ref aH, OldTextMeasure);
+        V2DText.GetTextBoxDIN(g, font, V2DText.GetOutputText(txt, view.Document, view), ref textWidth, ref textHeight, ref aH, false);
 
         g.Dispose();
         // For scaled text, the height is set from the world height and the width keeps the

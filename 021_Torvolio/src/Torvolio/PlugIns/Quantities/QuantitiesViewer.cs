@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.Quantities
         {
           QuantitiesVisibility visib;
           StringBuilder sbtext = new StringBuilder();
-          BaseObjectCollList objects = visProps.GetFilteredBaseObjectCollList();
+          BaseObjectCollList objects = visProps.GetSelectedWallAssociateObject();
 
           for (int j = 0; j < visProps.Visibilities.Count; j++)
           {
@@ -231,12 +231,12 @@ namespace Torvolio.PlugIns.Quantities
             }
           }
 
-          detailsForm.txtDetails.Text = sbtext.ToString();
+          detailsForm.Details.Text = sbtext.ToString();
         }
       }
       else
       {
-        detailsForm.txtDetails.Text = "";
+        detailsForm.Details.Text = "";
       }
 
       detailsForm.ShowDialog(Torvolio.CyCore.Application.MDIWindow);
@@ -350,7 +350,7 @@ namespace Torvolio.PlugIns.Quantities
         {
           // All view managers are disabled while the properties change and re-enabled in finally,
           // but only when this call did the disabling, so nested disabling is left untouched.
-          bool visViewManDisable = document.DisableAllViewMans(ViewManEnableToggleFlags.Long|ViewManEnableToggleFlags.Short);
+          bool visViewManDisable = document.DisableAllViewMans(ViewManEnableToggleFlags.WaitCursor|ViewManEnableToggleFlags.AccumulateUpdates);
           try
           {
             // The visualizer is taken out of its view manager before its properties change and
@@ -376,7 +376,7 @@ namespace Torvolio.PlugIns.Quantities
       else
       {
         // This branch uses document without a null check, unlike the branch above.
-        bool disbl2 = document.DisableAllViewMans(ViewManEnableToggleFlags.Long | ViewManEnableToggleFlags.Short);
+        bool disbl2 = document.DisableAllViewMans(ViewManEnableToggleFlags.WaitCursor | ViewManEnableToggleFlags.AccumulateUpdates);
         try
         {
           // Das gezeichnete Visualisierungs-Objekt holen...
@@ -408,9 +408,9 @@ namespace Torvolio.PlugIns.Quantities
     /// </summary>
     private void FinalizeVisualization(QuantitiesVisualizerProperties visz, bool resetMode)
     {
-      BaseObjectCollList objects = visz.GetFilteredBaseObjectCollList();
-      TypeList transTypes = resetMode ? new TypeList() : visz.GetUsedTransparencySubTypes();
-      TypeList viewmanTypes = resetMode ? new TypeList() : visz.GetUsedViewManSubTypes();
+      BaseObjectCollList objects = visz.GetSelectedWallAssociateObject();
+      TypeList transTypes = resetMode ? new TypeList() : visz.GetTransparentTypeList();
+      TypeList viewmanTypes = resetMode ? new TypeList() : visz.GetInvisibleTypeList();
 
       foreach (IBaseObject baseObject in objects)
       {
@@ -450,12 +450,12 @@ namespace Torvolio.PlugIns.Quantities
 
     private string GetMetricString(double metricValue)
     {
-      return FormatValue(UnitType.Metric, metricValue);
+      return FormatValue(UnitType.Length, metricValue);
     }
 
     private string GetAreaString(double areaValue)
     {
-      return FormatValue(UnitType.Surface, areaValue);
+      return FormatValue(UnitType.Area, areaValue);
     }
     private string GetVolumeString(double volumeValue)
     {
@@ -481,9 +481,9 @@ namespace Torvolio.PlugIns.Quantities
     {
       switch (metricUnitType)
       {
-        case UnitType.Metric:
+        case UnitType.Length:
           return "m";
-        case UnitType.Surface:
+        case UnitType.Area:
           return "m²";
         case UnitType.Volume:
           return "m³";

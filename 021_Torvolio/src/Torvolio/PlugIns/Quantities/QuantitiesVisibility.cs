@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.Quantities
       string bobj = info.GetString("BaseObjectType");
       // Stored type names are updated to the current namespace before resolving; an unknown name
       // yields a null type.
-      this.m_baseObjectType = Type.GetType(CyUtil.Serialization.Util.UpdateNamespace(bobj));
+      this.m_baseObjectType = Type.GetType(Torvolio.PrilaZo.Serialization.Util.UpdateNamespace(bobj));
       this.m_subTypeIndex = info.GetInt32("SubTypeIndex");
       this.subTypeName = info.GetString("SubTypeName");
       this.m_groupID = info.GetInt32("GroupID");
@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.Quantities
       // Setting 1 keeps any higher version a derived class or the loaded file already recorded.
       DataVersion = 1;
 
-      info.AddValue("BaseObjectType", CyUtil.Serialization.Util.GetSmartTypeDescription(m_baseObjectType));
+      info.AddValue("BaseObjectType", Torvolio.PrilaZo.Serialization.Util.GetSmartTypeDescription(m_baseObjectType));
       info.AddValue("SubTypeIndex", m_subTypeIndex);
       info.AddValue("SubTypeName", subTypeName);
       info.AddValue("GroupID", m_groupID);

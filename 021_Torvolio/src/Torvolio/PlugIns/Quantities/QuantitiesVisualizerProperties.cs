@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.Quantities
 			// there too.
 			this.m_AreaFormulaText.WorldHeight = 2.5;
 			this.m_AreaFormulaText.HAlign = HAlignment.Center;
-			this.m_AreaFormulaText.VAlign = VAlignment.Baseline;
+			this.m_AreaFormulaText.VAlign = VAlignment.Bottom;
 			this.m_ShowDissectedVolumes = false;
 			this.m_VolumeDissectionThreshold = 0.001;
 			this.m_VolumeOutputThreshold = 0.00001;
@@ -233,7 +233,7 @@ namespace Torvolio.PlugIns.Quantities
 					this.m_AreaFormulaText = new TextData();
 					this.m_AreaFormulaText.WorldHeight = 2.5;
 					this.m_AreaFormulaText.HAlign = HAlignment.Center;
-					this.m_AreaFormulaText.VAlign = VAlignment.Baseline;
+					this.m_AreaFormulaText.VAlign = VAlignment.Bottom;
 				}
 			}
 			if (base.DataVersion >= 2)
@@ -525,41 +525,41 @@ namespace Torvolio.PlugIns.Quantities
 		{
 			return new QuantitiesVisibilityCollList(3)
 			{
-				new SupportVisibility(BaseSupport.SupportAreaType.Loadbearing),
-				new SupportVisibility(BaseSupport.SupportAreaType.NotLoadbearing),
+				new SupportVisibility(BaseSupport.SupportAreaType.ContactArea),
+				new SupportVisibility(BaseSupport.SupportAreaType.SurfaceArea),
 				new SupportVisibility(),
-				new WallVisibility(WallAreaType.Loadbearing),
-				new WallVisibility(WallAreaType.NotLoadbearing),
+				new WallVisibility(WallAreaType.ContactArea),
+				new WallVisibility(WallAreaType.SurfaceArea),
 				new WallVisibility(),
 				new FloorVisibility(QuantitiesType.Area),
 				new FloorVisibility(QuantitiesType.Volume),
 				new FloorVisibility(QuantitiesType.Length),
 				new CeilingVisibility(QuantitiesType.Area),
 				new CeilingVisibility(QuantitiesType.Volume),
-				new ChimneyVisibility(BaseChimney.AreaType.Contact),
-				new ChimneyVisibility(BaseChimney.AreaType.Surface),
+				new ChimneyVisibility(BaseChimney.AreaType.ContactArea),
+				new ChimneyVisibility(BaseChimney.AreaType.SurfaceArea),
 				new ChimneyVisibility(),
-				new RoomVisibility(BRoom.AreaType.Total),
-				new RoomVisibility(BRoom.AreaType.Ceiling),
-				new RoomVisibility(BRoom.AreaType.Walls),
-				new RoomVisibility(BRoom.AreaType.Floor),
-				new RoomVisibility(BRoom.AreaType.UsedSpace),
-				new RoomVisibility(BRoom.VolumeType.Total),
-				new RoomVisibility(BRoom.VolumeType.UsedSpace),
+				new RoomVisibility(BRoom.AreaType.Din277NetAreaSum),
+				new RoomVisibility(BRoom.AreaType.VolumeSolidCeilingArea),
+				new RoomVisibility(BRoom.AreaType.VolumeSolidWallArea),
+				new RoomVisibility(BRoom.AreaType.FloorArea),
+				new RoomVisibility(BRoom.AreaType.WoFlVArea),
+				new RoomVisibility(BRoom.VolumeType.ContourVolume),
+				new RoomVisibility(BRoom.VolumeType.Din277NetVolume),
 				new StoryVisibility(0),
 				new StoryVisibility(1),
-				new SlabVisibility(QuantitiesType.Area),
-				new SlabVisibility(QuantitiesType.Volume),
-				new RoofVisibility(RoofAreaType.Total),
-				new RoofVisibility(RoofLengthType.ValleyCarrier),
-				new RoofVisibility(RoofLengthType.Ridges),
-				new RoofVisibility(RoofLengthType.Hips),
-				new RoofVisibility(RoofLengthType.VaulterHips),
-				new RoofVisibility(RoofLengthType.Valleys),
+				new SolidConstructionVisibility(QuantitiesType.Area),
+				new SolidConstructionVisibility(QuantitiesType.Volume),
+				new RoofVisibility(RoofAreaType.RoofCladdingArea),
+				new RoofVisibility(RoofLengthType.EavesLength),
+				new RoofVisibility(RoofLengthType.RidgeLength),
+				new RoofVisibility(RoofLengthType.AngleLength),
+				new RoofVisibility(RoofLengthType.VergeLength),
+				new RoofVisibility(RoofLengthType.ValleyLength),
 				new FoundationVisibility(QuantitiesType.Area),
 				new FoundationVisibility(QuantitiesType.Volume),
-				new StripFoundationVisibility(WallAreaType.Loadbearing),
-				new StripFoundationVisibility(WallAreaType.NotLoadbearing),
+				new StripFoundationVisibility(WallAreaType.ContactArea),
+				new StripFoundationVisibility(WallAreaType.SurfaceArea),
 				new StripFoundationVisibility()
 			};
 		}

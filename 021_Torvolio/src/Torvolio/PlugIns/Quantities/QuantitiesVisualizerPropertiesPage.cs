@@ -66,12 +66,12 @@ namespace Torvolio.PlugIns.Quantities
 		{
 			if (this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoChanges;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			QuantitiesVisualizerProperties quantitiesVisualizerProperties = base.Data as QuantitiesVisualizerProperties;
 			if (quantitiesVisualizerProperties == null)
 			{
-				return UpdateDialogDataResult.Undefined;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.Quantities
 				quantitiesVisualizerProperties.ShowDissectedVolumes = this.chkShowDissectedVolumes.Checked;
 				quantitiesVisualizerProperties.VolumeDissectionThreshold = this.numDissectionThreshold.Value;
 				quantitiesVisualizerProperties.VolumeOutputThreshold = this.numOutputThreshold.Value;
-				result = UpdateDialogDataResult.Saved;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.Quantities
 				this.chkShowDissectedVolumes.Checked = quantitiesVisualizerProperties.ShowDissectedVolumes;
 				this.numDissectionThreshold.Value = quantitiesVisualizerProperties.VolumeDissectionThreshold;
 				this.numOutputThreshold.Value = quantitiesVisualizerProperties.VolumeOutputThreshold;
-				result = UpdateDialogDataResult.Refreshed;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			this.SetEnabled(quantitiesVisualizerProperties);
 			this.updatingDialogData = false;

@@ -324,7 +324,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                     // the clipped zone line and given the entered width.
                     if (Math.Abs(delta) > 0.001)
                     {
-                        Line2 line = previewElement.GetClippingLine(previewElement.AreaF, line0);
+                        Line2 line = previewElement.GetBoundingLine2D(previewElement.AreaF, line0);
                         Vector2 center = (line.p1 + line.p2) * 0.5;
                         vDifference0 = line.GetDirection(true);
 

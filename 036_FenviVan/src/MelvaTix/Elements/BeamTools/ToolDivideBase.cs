@@ -669,8 +669,8 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             this.mTheRoofSurface = roofSurfaceLine;
             this.mAecParent = tmpBeamArea;
 
-            this.referencePlaneMatrix = roofCrease.RoofPlaneMatrix;
-		    this.referencePlaneMatrixInvers = roofCrease.RoofPlaneMatrixInvers;
+            this.referencePlaneMatrix = roofCrease.CreaseMatrix;
+		    this.referencePlaneMatrixInvers = roofCrease.MatrixToLocal;
 
             // The stored positions are x values along the reference edge at y = 0, taken into
             // world space with the crease plane matrix.

@@ -305,7 +305,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         if (roofCrease != null)
         {
           Matrix34 invareamatrix = Matrix34.Invert(areamatrix);
-          var surfaceList = roofCrease.GetRoofSurfaces(false);
+          var surfaceList = roofCrease.FindRoofSurfaces(false);
           foreach (IBaseObject surface in surfaceList)
           {
             CyRoofSurface roofsurface = ((BaseRoofSurface)surface).GetRoofSurface(invareamatrix);
@@ -320,12 +320,12 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
           // The inverse crease matrix is built lazily and must exist before the roof Y axis can be
           // taken from it.
-          if (roofCrease.m_InvMatrix == null)
+          if (roofCrease.CreaseMatrix == null)
           {
-            roofCrease.InitializeInvMatrix();
+            roofCrease.UpdateCreaseMatrix();
           }
 
-          Vector3 roofYAxis = roofCrease.m_InvMatrix.MultNormalNotNormalize(new Vector3(0.0, 1.0, 0.0));
+          Vector3 roofYAxis = roofCrease.CreaseMatrix.MultNormalNotNormalize(new Vector3(0.0, 1.0, 0.0));
           Vector3 wallAxis = new Vector3(Math.Sin(divider.mAngleZ), Math.Cos(divider.mAngleZ), 0.0);
           Vector3 wallDirGlobal = areamatrix.MultNormalNotNormalize(wallAxis);
 
@@ -595,7 +595,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
           z1 = 0;
           Matrix34 mat = divideCrease.GetGlobalMatrix();
 
-          BaseObjectCollList surfaceList = divideCrease.GetRoofSurfaces(false);
+          BaseObjectCollList surfaceList = divideCrease.FindRoofSurfaces(false);
 
           if (surfaceList != null)
           {

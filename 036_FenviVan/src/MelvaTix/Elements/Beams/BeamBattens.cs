@@ -143,12 +143,12 @@ namespace FenviVan.MelvaTix.Elements.Beams
         }
 
         // On a double roof, clipping uses the second crease's surfaces when it has one.
-        Poly3List clippingPolyList = baseCrease.RoofRelatedPolyList; // roof surfaces to use for ray clipping
+        Poly3List clippingPolyList = baseCrease.RoofSurfaces; // roof surfaces to use for ray clipping
         if(crease.WithDoubleRoof)
         {
-          AECRoofCrease secondCrease = baseCrease.SecondCrease;
+          BaseRoofDoubleCrease secondCrease = baseCrease.DoubleRoofCrease;
           if(secondCrease != null)
-            clippingPolyList = secondCrease.RoofRelatedPolyList;
+            clippingPolyList = secondCrease.RoofSurfaces;
         }
         // With no roof surfaces, the rays stay unclipped and run to their full length.
         if(clippingPolyList.Count > 0)

@@ -425,8 +425,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     objToCut.Add( this );
                     // The crease transformations are refreshed first, because CalcRafterGeometry
                     // works from them.
-                    bc.GetXMTransformation();
-                    bc.SetRafterTransformations();
+                    bc.UpdateCreaseMatrix();
+                    bc.UpdateSurfaceLists();
 
                     RayXYZArray rayArray = rss.CalcRafterGeometry( bc, objToCut );
                     if( rayArray != null && rayArray.Rays.Count > 0 )

@@ -162,7 +162,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             catch { }
         }
 
-        internal override void CalcLedgeConstructionLine(Line3List ledgeConstructionLines)
+        internal override void CollectLines(Line3List ledgeConstructionLines)
         {
             // Throws a NullReferenceException if the element has no CorrugatedProperties.
             SolidPolyAlongSpline spline = CorrugatedProps.Bough.Solids[0] as SolidPolyAlongSpline;

@@ -87,7 +87,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             catch { }
         }
 
-        internal override void CalcLedgeConstructionLine(Line3List ledgeConstructionLines)
+        internal override void CollectLines(Line3List ledgeConstructionLines)
         {
             StandingSeamProperties props = this.NcBeamProperties as StandingSeamProperties;
             if (props == null) return;

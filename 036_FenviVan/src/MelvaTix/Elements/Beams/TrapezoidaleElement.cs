@@ -143,7 +143,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         /// +CrossSectionHeight/2. With Height 0.30, halfHeight is 0.15, so an edge from (y -0.03, z
         /// 0.15) to (y 0.03, z 0.15) gives a start point at (0, 0.15).
         /// </summary>
-        internal override void __n3cbc025e4a4836cd3d6be94d(Line3List lines)
+        internal override void CollectLines(Line3List lines)
         {
             // This needs TrapezProps and at least one solid in Bough. Any other solid type adds no
             // lines.

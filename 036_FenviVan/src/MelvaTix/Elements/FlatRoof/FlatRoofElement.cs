@@ -726,7 +726,7 @@
                         // When the vertex count changes, the wind zone's per-edge data is resized
                         // before the new shape is copied into it.
                         if (windZone.RoofSurface != null && windZone.RoofSurface.Points.Count != FlatRoofProps.OutsidePoly.Points.Count)
-                            WindZoneProps.SetEdgeCount(FlatRoofProps.OutsidePoly.Points.Count);
+                            WindZoneProps.CreateItems(FlatRoofProps.OutsidePoly.Points.Count);
                         // Use same shape.
                         windZone.RoofSurface = FlatRoofProps.OutsidePoly;
                         // The roof owns the wind settings: its copy goes to the child here and
@@ -749,9 +749,9 @@
                         geometry.Add(FlatRoofProps.OutsidePoly);
                         // Zones and factors must be recalculated before orientation factors and
                         // the solid, because these later steps use the newer zone layout.
-                        windZone.UpdateZones(geometry);
-                        windZone.UpdateFactors(geometry);
-                        windZone.UpdateOrientationFactors();
+                        windZone.UpdateSurface(geometry);
+                        windZone.UpdatePolygonZones(geometry);
+                        windZone.UpdatePolyGeometry();
                         windZone.ConstructSolidGeometry();
                         // Values worked out by the wind zone are copied back, so the roof's
                         // properties dialog shows them.

@@ -135,7 +135,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 
       CreateVisuMaterials();
       // Sized by the outline's point count, which appears to tie one wind item to each edge.
-      WindProperties.Fc(surPoly.Points.Count);
+      WindProperties.CreateItems(surPoly.Points.Count);
 
     }
 
@@ -624,10 +624,10 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                     return;
                   Line2 edge2 = new Line2(edgePoint1, ev1);
                   int ptIdx1 = roof.Points.IndexOf(edge);
-                  double width1 = windProps.GetZoneTypWidth(edge.Info.TypeID, ptIdx1);
+                  double width1 = windProps.GetWindZonePara(edge.Info.TypeID, ptIdx1);
                   CyRoofEdge rayRoofEdge = rayEdge.Tag as CyRoofEdge;
                   int ptIdx2 = roof.Points.IndexOf(rayRoofEdge);
-                  double width2 = windProps.GetZoneTypWidth(rayRoofEdge.Info.TypeID, ptIdx2);
+                  double width2 = windProps.GetWindZonePara(rayRoofEdge.Info.TypeID, ptIdx2);
                   Poly2 clipRec = CreateParallelIntersectionRectangleMakro(edge2, width1, edge1, width2, height, false);
                   Poly2List clipRes = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, windArea, clipRec);
 
@@ -661,10 +661,10 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                     return;
                   CyRoofEdge rayRoofEdge = rayEdge.Tag as CyRoofEdge;
                   int ptIdx2 = roof.Points.IndexOf(rayRoofEdge);
-                  double width2 = windProps.GetZoneTypWidth(rayRoofEdge.Info.TypeID, ptIdx2);
+                  double width2 = windProps.GetWindZonePara(rayRoofEdge.Info.TypeID, ptIdx2);
                   Line2 edge2 = new Line2(ev2, edgePoint1);
                   int ptIdx1 = roof.Points.IndexOf(edge);
-                  double width1 = windProps.GetZoneTypWidth(edge.Info.TypeID, ptIdx1);
+                  double width1 = windProps.GetWindZonePara(edge.Info.TypeID, ptIdx1);
                   // revert is true here so the rectangle is built from the opposite intersection
                   // point, which mirrors the start-side case.
                   Poly2 clipRec = CreateParallelIntersectionRectangleMakro(edge1, width2, edge2, width1, height, true);

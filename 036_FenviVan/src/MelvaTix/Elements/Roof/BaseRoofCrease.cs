@@ -31,7 +31,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
     using Torvolio.CyMath.Geo2D;
     using B = FenviVan.MelvaTix.Elements.Beams.BeamRafter;
     using D = FenviVan.MelvaTix.IxreTia.Crease;
-    using J = FenviVan.MelvaTix.Elements.Roof.MergedCreases;
+    using J = FenviVan.MelvaTix.Elements.Roof.BaseRoofDoubleCrease;
     using K = FenviVan.MelvaTix.Elements.Beams.BeamBattens;
 
     /// <summary>
@@ -45,7 +45,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         internal RayXYZArray purlinRays;
         internal Poly3List transformedSurfaces = new Poly3List();
         internal Poly3List roofSurfaces = new Poly3List();
-        internal Poly3List claddingSurfaces = new Poly3List();
+        internal Poly3List roofSurfaceList = new Poly3List();
         internal Poly3List topCladdingSurfaces = new Poly3List();
         internal Matrix34 globalMatrix, inverseGlobalMatrix;
 		#endregion
@@ -207,13 +207,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     // Only types 1, 2 and 3 have a material; any other type leaves the material
                     // null.
                     case 1:      // inf
-                        materialIndex = (int)ModelType.RoofInsideBoardings;
+                        materialIndex = (int)RoofMaterial.InfPurlin;
                         break;
                     case 2:      // typ-purlin
-                        materialIndex = (int)ModelType.RoofWoodLathing;
+                        materialIndex = (int)RoofMaterial.CentrePurlin;
                         break;
                     case 3:      // ridgepurlin
-                        materialIndex = (int)ModelType.RoofRidgePurlin;
+                        materialIndex = (int)RoofMaterial.RidgePurlin;
                         break;
                 }
 
@@ -436,7 +436,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
 
                 // Matched beams past the number of handled rays are kept only if manual or
-                // rotated; others are left out of placed and removed later by UpdatePurlins.
+                // rotated; others are left out of placed and removed later by CreatePurlins.
                 if (handled.Count < matching.Count)
                 {
                     for(int j = handled.Count; j < matching.Count; j++)
@@ -499,7 +499,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <summary>
         /// hier wird das kantenholz montiert
         /// </summary>
-        internal void UpdatePurlins()
+        internal void CreatePurlins()
         {
             try
             {
@@ -635,7 +635,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 						if(i == surface.PointCount - 1) next = surface.Points[0] as CyRoofEdge;
 						else      next = surface.Points[i + 1] as CyRoofEdge;
 					
-						if(edge.OnLineSegment(previous, next)) redundant.Add(edge);
+						if(Vector3.OnLineSegment(edge, previous, next, 0.0001)) redundant.Add(edge);
 					}
                 }
 
@@ -651,16 +651,16 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			}		
 		}
 
-        internal virtual void UpdateRoofSurfaces()
+        internal virtual void CreateRoofSurfaces()
         {
-            this.UpdateRoofSurfaces(typeof(BaseRoofSurface));
+            this.CreateRoofSurfaces(typeof(BaseRoofSurface));
         }
 
-        internal virtual BaseRoofSurface CreateRoofSurfaceElement(CyRoofSurface surface)
+        internal virtual BaseRoofSurface CreateRoofSurface(CyRoofSurface surface)
         {
             return new BaseRoofSurface(this.Document,
                 new RoofSurfaceProperties(typeof(BaseRoofSurface), 
-                (int)ModelType.Undefined), surface);
+                0), surface);
         }
 
         internal virtual B CreateRafter(Document doc, Matrix34 matrix, double length, FenviVan.MelvaTix.Elements.Beams.BaseNcBeamProperties props)
@@ -676,7 +676,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		/// <summary>
 		/// positions the roof surfaces
 		/// </summary>
-		internal void UpdateRoofSurfaces(System.Type surfaceType)
+		internal void CreateRoofSurfaces(System.Type surfaceType)
 		{
 		    try
 		    { 
@@ -692,7 +692,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 else
                 {                
-                    var surfaces = this.GetCreaseSurfaces();
+                    var surfaces = this.GetSurfacePolys();
                     if (surfaces != null)
                     {
                         // Surface elements are reused by index; extra geometry gets new elements
@@ -707,7 +707,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             }
                             else
                             {
-                                var newSurface = this.CreateRoofSurfaceElement(surfaces[t] as CyRoofSurface);
+                                var newSurface = this.CreateRoofSurface(surfaces[t] as CyRoofSurface);
                                 this.AddChildElement(newSurface, false);
                                 newSurface.ConstructSolidGeometry();
                             }
@@ -730,7 +730,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }		
 		}
 
-        internal virtual Poly3List GetCreaseSurfaces()
+        internal virtual Poly3List GetSurfacePolys()
         {
             try
             {
@@ -778,7 +778,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 if (existsSurfaceElements.Count < 1)
                 {
                     var surface = new BaseRoofSurface(this.Document, new RoofSurfaceProperties(typeof(BaseRoofSurface), 
-                        (int)ModelType.Undefined), null);
+                        0), null);
                     this.AddChildElement(surface, false);
                     surface.ConstructSolidGeometry();
                 }
@@ -795,7 +795,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
         }
 
-        internal void UpdateBattens()
+        internal void CreateCladding()
         {
             try
             {
@@ -819,7 +819,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             FenviVan.MelvaTix.Elements.Beams.eNcBeamTypes.RoofBattens, true);
                         props.Width = crease.Battens.LathWidth;
                         props.Height = crease.Battens.LathHeight;
-                        props.Name = ResourceHelper.GetString("strBeamBattens");
+                        props.Name = FenviVan.MelvaTix.ResourceHelper.GetString("strBeamBattens");
 
                         var batten = new K(this.Document, props);
                         this.AddChildElement(batten, false);
@@ -846,7 +846,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
         }
 
-        internal virtual RayXYZArray ClipAxisList(RayXYZArray axes, CyRoofSurface surface)
+        internal virtual RayXYZArray RafterAxisClipping(RayXYZArray axes, CyRoofSurface surface)
         {            
             // In hall construction holes are dropped from a copy of the surface before clipping,
             // so rafter axes run through openings; the surface itself is left unchanged.
@@ -873,7 +873,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             
             for (int i = 0; i < rays.Count; i++)
             {
-                var item = rays.Item(i).Tag as ab.J;
+                var item = rays.Item(i).Tag as ab.RafterBeamInfo;
                 
                 B foundEqualRafter = null;
                 try 
@@ -922,13 +922,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     var bp = new FenviVan.MelvaTix.Elements.Beams.BaseNcBeamProperties(item.parentBeam.BeamProperties, item.ncNode);
                     var rafter = this.CreateRafter(this.Document, bp);
                     ((BaseObject)rafter).Document = this.Document;
-                    ((item.parentBeam.Parent as AECElement).AddChildElement(rafter, false)); 
+                    (item.parentBeam.Parent as AECElement).AddChildElement(rafter, false);
                 }
             }            
         }
         internal FenviVan.MelvaTix.Elements.Beams.BaseNcBeamProperties GetTrimmerProperties(ab.TrimmerInfo trimmer)
         {
-            return FenviVan.MelvaTix.Elements.Beams.BeamTrimmerJoint.ark(trimmer.ParentAECElement, trimmer.location);
+            return FenviVan.MelvaTix.Elements.Beams.BeamTrimmerJoint.GetBaseCreationNcBeamProperties(trimmer.ParentAECElement, trimmer.location);
         }
 
         /// <summary>
@@ -977,7 +977,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     var newRay = sc.bcj(manualRay, manualRaylist, dTol);
                     if ((newRay != null) && (newRay.Tag != null) && RayXYZ.LineAboutLine(newRay, manualRay, dTol))  // found some manual there
                     {
-                        var parent = manualRay.Tag as ab.J;
+                        var parent = manualRay.Tag as ab.RafterBeamInfo;
                         if (parent != null && parent.parentBeam != null) baseRafterListOut.Add(parent.parentBeam);
                         manualRay.Tag = null;           // locks the ray that it will not get calculated twice.         
                     }
@@ -995,7 +995,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <summary>
         /// die sparren werden in den crease eingepasst.
         /// </summary>
-        internal void UpdateRafters()
+        internal void CreateRafters()
         {
             this.rafterRays = new RayXYZArray();
             var rafters = this.FindRafters(true, typeof(J));
@@ -1052,7 +1052,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <summary>
         /// aufdachung generieren.
         /// </summary>
-        internal void ConstructBeamAreas()
+        internal void Trimmen()
         {
             foreach (BaseObject bo in this.FindChildren(typeof(FenviVan.MelvaTix.Elements.Beams.BaseBeamArea), true))
             {
@@ -1070,7 +1070,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 // Coupling purlin areas take cladding surfaces in the order found; when there are
                 // fewer surfaces than areas the index error is ignored and the area keeps its old
                 // surface.
-                try { area.CladdingSurface = this.claddingSurfaces[index++] as CyRoofSurface; }
+                try { area.CladdingSurface = this.roofSurfaceList[index++] as CyRoofSurface; }
                 catch { }
             }
         }
@@ -1129,7 +1129,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <summary>
         /// die flächen werden von global auf lokal zu updaten erstellt
         /// </summary>
-        internal void UpdateMatrices()
+        internal void UpdateCreaseMatrix()
         {
             this.globalMatrix = this.GetGlobalMatrix();
             this.inverseGlobalMatrix = Matrix34.Invert(this.globalMatrix);
@@ -1151,7 +1151,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             return array;
         }
         
-        internal RayXYZArray GetSurfaceEdges(bool withHoles)
+        internal RayXYZArray GetEdgeRays(bool withHoles)
         {
             RayXYZArray array = new RayXYZArray();
             foreach (CyRoofSurface surface in this.roofSurfaces)
@@ -1173,7 +1173,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 base.ClearSolidGeometry();
                 // The global and inverse matrices must be current before UpdateSurfaceLists, which
                 // moves each surface into crease space with the inverse matrix.
-                this.UpdateMatrices();
+                this.UpdateCreaseMatrix();
                 this.UpdateSurfaceLists();
 
                 var children = new BaseObjectCollList();
@@ -1213,7 +1213,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     var sectionData = section.SectionProperties.Data;
                     if (sectionData.AutoSectionWidth && sectionData.OppoSection != null)
                     {
-                        // Origin and x point come from the global matrix, so UpdateMatrices must
+                        // Origin and x point come from the global matrix, so UpdateCreaseMatrix must
                         // run before this step; the order at the top of this method is needed for
                         // that.
                         var origin = this.globalMatrix.MultPointUV(0, 0, 0);
@@ -1257,11 +1257,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 // are refreshed and existing rafters and purlins are left as they are.
                 if (shape != null && shape.ShapeProps.IsFreeTimberWork)
                 {
-                    this.UpdatePurlins();
-                    this.UpdateBattens();                    
-                    this.UpdateRafters();
+                    this.CreatePurlins();
+                    this.CreateCladding();                    
+                    this.CreateRafters();
                 }
-                else this.UpdateBattens();
+                else this.CreateCladding();
             }
             catch(Exception ex)
             {
@@ -1355,7 +1355,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             var pieces = new Poly3List();
             foreach (var poly in polys)
             {
-                var difference = Poly3W.Difference(poly, clipList);
+                var difference = Poly3W.Difference(poly, clipPoly) ?? new List<Poly3> { poly }; // null: no overlap, the piece stays whole
                 foreach (var part in difference)
                     if (part.Points.Count > 2) pieces.Add(part);
             }
@@ -1424,7 +1424,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             return points;
         }
 
-        internal void ApplyToRoofCrease(CyRoofCreaseBase roofCrease)
+        internal void UpdateReference(CyRoofCreaseBase roofCrease)
         {
             var crease = this.CreaseProperties.Data;
             if (!crease.IsVerge)
@@ -1582,7 +1582,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 return this.FindParent(typeof(BaseRoofSection)) as BaseRoofSection;
             }
         }
-        internal J MergedCreasesElement
+        internal J DoubleRoofCrease
         {
             get
             {
@@ -1592,7 +1592,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
         }
         
-        internal void CollectRafterLines(Line3List c)
+        internal void GetAufholzVertical(Line3List c)
         {
             var e = this.FindChildren(typeof(B), true);
             Matrix34 m = null; Vector3 s = null;
@@ -1613,7 +1613,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
         }
 
-        internal void CollectBattenLines(Line3List c)
+        internal void GetAufholzPlumb(Line3List c)
         {
             var cl = this.FindChildren(typeof(K), false);
             // A null global matrix makes MultPoint throw here; there is no handler in this method.
@@ -1634,7 +1634,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
             }
         }
-        internal void CollectCouplingPurlinLines(Line3List c)
+        internal void GetAufholzHorizontal(Line3List c)
         {
             // holt die kp-purlins falls vorhanden.
             var e = this.FindChildren(typeof(FenviVan.MelvaTix.Elements.Beams.BeamCouplingPurlin), true);
@@ -1653,7 +1653,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
         }
 
-        internal void CollectCouplingPurlinAreaLines(Line3List c)
+        internal void GetAufholzVertical2(Line3List c)
         {
             var dd = this.FindChildren(typeof(FenviVan.MelvaTix.Elements.Beams.BeamCouplingPurlinArea), true, typeof(BaseDormerShape));
             Matrix34 m = null, kc = null;
@@ -1706,23 +1706,23 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
         }
 
-        internal void CollectTrapezoidalLines(Line3List c)
+        internal void GetAufholzLathing(Line3List c)
         {
             var cc = this.FindChildren(typeof(FenviVan.MelvaTix.Elements.Beams.TrapezoidaleElement), true);
             foreach (BaseObject bo in cc)
             {
                 var s = (FenviVan.MelvaTix.Elements.Beams.TrapezoidaleElement)bo;
-                s.__n3cbc025e4a4836cd3d6be94d(c);
+                s.CollectLines(c);
             }
         }
 
-        internal void CollectStandingSeamLines(Line3List c)
+        internal void GetAufholzStandingSeamLathing(Line3List c)
         {
             var cc = this.FindChildren(typeof(FenviVan.MelvaTix.Elements.Beams.StandingSeamElement), true);
             foreach (BaseObject bo in cc)
             {
                 var s = (FenviVan.MelvaTix.Elements.Beams.StandingSeamElement)bo;
-                s.__n3cbc025e4a4836cd3d6be94d(c);
+                s.CollectLines(c);
             }
         }
 
@@ -1732,23 +1732,159 @@ namespace FenviVan.MelvaTix.Elements.Roof
             foreach (BaseObject bo in cc)
             {
                 var s = (FenviVan.MelvaTix.Elements.Beams.CorrugatedSheetElement)bo;
-                s.__n3cbc025e4a4836cd3d6be94d(c);
+                s.CollectLines(c);
             }
         }
 
-        internal string GetWindZone(Vector2 u)
+        internal string GetWindZoneUnderPos(Vector2 u)
         {
             var zones = this.FindChildren(typeof(RoofWindZoneElement), false);
             foreach (BaseObject bo in zones)
             {
                 var zone = bo as RoofWindZoneElement;
-                var r = zone.wd(u);
+                var r = zone.GetZoneName(u);
                 if (r != null) return r;
             }
 
             // An empty string means no wind zone element returned a zone for this point.
             return "";
         }
+        #region axes, matrices and surface lists of the crease
+
+        /// <summary>
+        /// rafter axes of the crease (set by the roof structure, read when the rafters are placed)
+        /// </summary>
+        internal RayXYZArray RafterAxes
+        {
+            get { return this.rafterRays; }
+            set { this.rafterRays = value; }
+        }
+
+        /// <summary>
+        /// purlin axes of the crease (set by the roof structure, read when the purlins are placed)
+        /// </summary>
+        internal RayXYZArray PurlinAxes
+        {
+            get { return this.purlinRays; }
+            set { this.purlinRays = value; }
+        }
+
+        /// <summary>
+        /// the roof surfaces in crease coordinates (x along the eaves, y up the slope), same order
+        /// as SurfacePolygons
+        /// </summary>
+        internal Poly3List RoofSurfaces => this.transformedSurfaces;
+
+        /// <summary>
+        /// the roof surfaces of the surface elements in world coordinates
+        /// </summary>
+        internal Poly3List SurfacePolygons => this.roofSurfaces;
+
+        /// <summary>
+        /// the bottom cladding surfaces of the crease (world coordinates), filled by the roof shape
+        /// </summary>
+        internal Poly3List CladdingElements => this.roofSurfaceList;
+
+        /// <summary>
+        /// takes the cladding surfaces from world into crease coordinates, like RoofSurfaces
+        /// </summary>
+        internal Matrix34 CladdingMatrix => this.inverseGlobalMatrix;
+
+        /// <summary>
+        /// crease to world matrix (roof level included); null until UpdateCreaseMatrix ran
+        /// </summary>
+        internal Matrix34 CreaseMatrix => this.globalMatrix;
+
+        /// <summary>
+        /// world to crease matrix; null until UpdateCreaseMatrix ran
+        /// </summary>
+        internal Matrix34 MatrixToLocal => this.inverseGlobalMatrix;
+
+        /// <summary>
+        /// names the roof structure uses for the same axes, matrices and lists: the crease plane
+        /// matrix, the rafter axes, the surfaces in world and in crease coordinates
+        /// </summary>
+        internal Matrix34 MatrixToGlobal => this.globalMatrix;
+        internal Matrix34 ParentSectionPlane => this.globalMatrix;
+        internal Matrix34 SectionAxisXLocalMatrix => this.inverseGlobalMatrix;
+        internal RayXYZArray cRays => this.rafterRays;
+        internal Poly3List ParentSurfaces => this.roofSurfaces;
+        internal Poly3List LocalSurfaces => this.transformedSurfaces;
+        internal BaseRoofCrease LinkedCrease => this.DoubleRoofCrease;
+        internal void UpdateSectionPlanes() { this.UpdateCreaseMatrix(); }
+        internal void UpdateRoofPolygonPlanes() { this.UpdateSurfaceLists(); }
+        internal BaseObjectCollList GetRoofSurfaceElements(bool deep) => this.FindRoofSurfaces(deep);
+        internal RayXYZArray ClipAxesBySurface(RayXYZArray axes, CyRoofSurface surface) => this.RafterAxisClipping(axes, surface);
+        internal B NewRafter(Document doc, FenviVan.MelvaTix.Elements.Beams.BaseNcBeamProperties props) => this.CreateRafter(doc, props);
+
+        /// <summary>
+        /// buffer of the surfaces in crease coordinates; set to null it is built again by the
+        /// next UpdateBaseObject
+        /// </summary>
+        internal Poly3List surfaceBuffer
+        {
+            get { return this.transformedSurfaces; }
+            set { this.transformedSurfaces = value; }
+        }
+
+        /// <summary>
+        /// drops the rafter axes, they are calculated again by the roof structure
+        /// </summary>
+        internal void ClearRafters()
+        {
+            this.rafterRays = null;
+        }
+
+        /// <summary>
+        /// drops the purlin axes, they are calculated again by the roof structure
+        /// </summary>
+        internal void ClearPurlins()
+        {
+            this.purlinRays = null;
+        }
+
+        /// <summary>
+        /// builds the roof surface elements from the crease data and brings matrices and surface
+        /// lists up to date
+        /// </summary>
+        internal void UpdateBaseObject()
+        {
+            try
+            {
+                this.CreateRoofSurfaces();
+                this.UpdateCreaseMatrix();
+                this.UpdateSurfaceLists();
+            }
+            catch (Exception ex)
+            {
+                Logging.Log(this, ex);
+            }
+        }
+
+        /// <summary>
+        /// the rafter axes are taken again from the rafters of the crease (each one along its beam,
+        /// at mid height of its box, tagged with its beam info)
+        /// </summary>
+        internal void UpdateProjectRays()
+        {
+            var rays = new RayXYZArray();
+            Matrix34 m = null; Vector3 s = null;
+            foreach (BaseObject bo in this.FindRafters(true, typeof(J)))
+            {
+                var rafter = (B)bo;
+                if (rafter.GetBoxParameter(out m, out s))
+                {
+                    var info = new ab.RafterBeamInfo();
+                    info.parentBeam = rafter;
+                    info.ncNode = rafter.Bough;
+                    info.parentCrease = this;
+                    rays.Add(new RayXYZ(true, m.MultPoint(new Vector3(0, 0, s.z * 0.5)), m.MultPoint(new Vector3(s.x, 0, s.z * 0.5)), info));
+                }
+            }
+            this.rafterRays = rays;
+        }
+        #endregion
+
         #region Graphic properties
 
         /// <summary>

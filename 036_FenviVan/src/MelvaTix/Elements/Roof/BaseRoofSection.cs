@@ -454,7 +454,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             // and it is added as a child of that crease, not of the section.
             if (crData.WithDoubleRoof)
             {
-                BaseInnerRoof creaseElementDouble = new BaseInnerRoof(this.Document, crProps);
+                BaseRoofDoubleCrease creaseElementDouble = new BaseRoofDoubleCrease(this.Document, crProps);
                 creaseElement.AddChildElement(creaseElementDouble, false);
             }
         }
@@ -602,7 +602,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     BaseRoofCrease crease = (BaseRoofCrease)bo;
                     crease.ConstructSolidGeometry();
 
-                    BaseInnerRoof doubleRoof = crease.DoubleRoof;
+                    BaseRoofDoubleCrease doubleRoof = crease.DoubleRoofCrease;
 
                     if (doubleRoof != null)
                     {

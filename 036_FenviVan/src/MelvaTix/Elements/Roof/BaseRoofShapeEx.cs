@@ -250,14 +250,14 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 					// search for counter Polygon
 					foreach (RoofWindZoneElement roofWindZoneElement in windZoneElementList)
-						roofWindZoneElement.CalcCounterPolygon(tempSurfaceList);
+						roofWindZoneElement.ComputePolygonWindWidth(tempSurfaceList);
 					// Search for outer surface overlapSurface
 					foreach (RoofWindZoneElement roofWindZoneElement in windZoneElementList)
-						roofWindZoneElement.CalcOuterPolygon(tempSurfaceList);
+						roofWindZoneElement.ComputePolygons(tempSurfaceList);
 					// Position correction
 					foreach (RoofWindZoneElement roofWindZoneElement in windZoneElementList)
 					{
-						roofWindZoneElement.PositionCorrection(GetLevelZ());
+						roofWindZoneElement.ComputeWindAreas(GetLevelZ());
 						roofWindZoneElement.ConstructSolidGeometry();
 					}
 				}

@@ -78,14 +78,14 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// instead of its own, if that crease exists.
 				if (b1.CreaseProperties.Data.WithDoubleRoof == true)
 				{
-					BaseRoofCrease brc = b1.DoppelteAufsparrung;
+					BaseRoofCrease brc = b1.DoubleRoofCrease;
 					if (brc != null)
 					{
-						retIBaseObjectCollectionList.AddRange(brc.GetRoofSurfaceCollection(true));
+						retIBaseObjectCollectionList.AddRange(brc.FindRoofSurfaces(true));
 						continue;
 					}
 				}
-				retIBaseObjectCollectionList.AddRange(b1.GetRoofSurfaceCollection(true));
+				retIBaseObjectCollectionList.AddRange(b1.FindRoofSurfaces(true));
 			}
 			return retIBaseObjectCollectionList;
 		}

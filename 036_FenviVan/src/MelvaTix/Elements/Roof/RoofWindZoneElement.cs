@@ -1316,9 +1316,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
             if (d < -0.0001 || d > 0.0001)
             {
               var beginLine = new Line2(s_line2, org);
-              double beginH = windProperties.GetHeight(edgeBegin.Info.TypeID);
+              double beginH = windProperties.GetEffWidth(edgeBegin.Info.TypeID);
               CyRoofEdge edgeBegin2 = ray.Tag as CyRoofEdge;
-              double rayH = windProperties.GetHeight(edgeBegin2.Info.TypeID);
+              double rayH = windProperties.GetEffWidth(edgeBegin2.Info.TypeID);
 
               var poly21 = GetPoly2(beginLine, beginH, g, rayH, windwidth_half, false);
               var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly21);
@@ -1343,9 +1343,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
             if (dist2 < -0.0001 || dist2 > 0.0001)
             {
               CyRoofEdge edgeEnd3 = ray.Tag as CyRoofEdge;
-              double rayH = windProperties.GetHeight(edgeEnd3.Info.TypeID);
+              double rayH = windProperties.GetEffWidth(edgeEnd3.Info.TypeID);
               var endLine = new Line2(end, ee2_o);
-              double endH = windProperties.GetHeight(edgeEnd1.Info.TypeID);
+              double endH = windProperties.GetEffWidth(edgeEnd1.Info.TypeID);
 
               var poly22 = GetPoly2(h, rayH, endLine, endH, windwidth_half, true);
               var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly22);
@@ -1510,7 +1510,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
               Vector2 v1 = new Vector2(s_line2);
               Vector2 v2 = new Vector2(org);
-              var poly21 = GetPoly2(v1, v2, windwidth_half, windProperties.GetHeight(edgeBegin.Info.TypeID));
+              var poly21 = GetPoly2(v1, v2, windwidth_half, windProperties.GetEffWidth(edgeBegin.Info.TypeID));
               var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly21);
               if (and1 != null && and1.Count == 1)
                 rayed.CopyValuesFrom(and1[0]);
@@ -1534,7 +1534,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
               Vector2 v2 = new Vector2(end);
               Vector2 v3 = new Vector2(ee2_o);
 
-              var poly22 = GetPoly2(v2, v3, windwidth_half, windProperties.GetHeight(edgeEnd1.Info.TypeID));
+              var poly22 = GetPoly2(v2, v3, windwidth_half, windProperties.GetEffWidth(edgeEnd1.Info.TypeID));
               var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly22);
               if (and2 != null && and2.Count == 1)
                 rayed.CopyValuesFrom(and2[0]);

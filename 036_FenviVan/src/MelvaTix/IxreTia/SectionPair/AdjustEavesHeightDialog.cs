@@ -157,7 +157,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			// numEavesHeight
 			// 
 			this.numEavesHeight.BackColor = System.Drawing.Color.Transparent;
-			this.numEavesHeight.BatiValueType = FenviVan.MelvaTix.Tools.eBatiNumericValueType.Length;
+			this.numEavesHeight.BatiValueType = FenviVan.MelvaTix.Tools.eRennotraNumericValueType.Length;
 			this.numEavesHeight.DecimalPlaces = 3;
 			resources.ApplyResources(this.numEavesHeight, "numEavesHeight");
 			this.numEavesHeight.MaxValue = 9999D;

@@ -116,7 +116,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			componentResourceManager.ApplyResources(this.ultraGroupBox2, "ultraGroupBox2");
 			this.ultraGroupBox2.Name = "ultraGroupBox2";
 			this.numRidgeHeight.BackColor = Color.Transparent;
-			this.numRidgeHeight.BatiValueType = eBatiNumericValueType.Length;
+			this.numRidgeHeight.BatiValueType = eRennotraNumericValueType.Length;
 			componentResourceManager.ApplyResources(this.numRidgeHeight, "numRidgeHeight");
 			this.numRidgeHeight.MaxValue = 9999;
 			this.numRidgeHeight.Name = "numRidgeHeight";

@@ -2122,7 +2122,7 @@ namespace Torvolio.CaltaRa.Model
 			// for zero clipped areas, wrong intersections and so on
 			if (ls.Count == 0)
 			{
-				contour.Winding = WindingRule.Clockwise;
+				contour.Winding = WindingRule.CounterClockwise;
 				ls.Add (contour);
 			}
 

@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                         {
                             // The building area uses the Usable area type, no matter which rooms
                             // are selected.
-                            CyCore.Quantities.AreaResult resultBuilding = building.GetAreaResult(BRoom.AreaType.Usable);
+                            CyCore.Quantities.AreaResult resultBuilding = building.GetAreaResult(BRoom.AreaType.Din277NetAreaSum);
                             BuildingInfo buildingInfo = new BuildingInfo(building.Props.ObjectName, resultBuilding.Formula, resultBuilding.Area);
                             foreach (BStory story in building.Stories)
                             {
@@ -117,15 +117,15 @@ namespace Torvolio.PlugIns.Quantities.Export
                                         // Rooms are grouped by boundary type: BoundBy first, then
                                         // ScaleBy, then BoundByAndScaleBy. Selected rooms of any
                                         // other type are left out.
-                                        if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.BoundBy)
+                                        if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.TypeA)
                                         {
                                             normalRooms.Add(roomInfo);
                                         }
-                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.ScaleBy)
+                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.TypeB)
                                         {
                                             zwischs.Add(roomInfo);
                                         }
-                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.BoundByAndScaleBy)
+                                        else if (room.AreaProps.Bounds == RoomAreaProperties.BoundaryType.TypeC)
                                         {
                                             specialShapes.Add(roomInfo);
                                         }
@@ -162,14 +162,14 @@ namespace Torvolio.PlugIns.Quantities.Export
 
             }
             else
-                return ExportError.NoEnvironment;
+                return ExportError.NoData;
 
 
             genericExportList = exportList;
             // Only a real export asks for a target file; cancelling that dialog stops before
             // anything is written.
-            if (exportMode == ExportMode.Export && !GetExportFile())
-                return ExportError.CancelByUser;
+            if (exportMode == ExportMode.Printer && !GetExportFile())
+                return ExportError.UserAborted;
 
             return base.Write(exportMode);
         }

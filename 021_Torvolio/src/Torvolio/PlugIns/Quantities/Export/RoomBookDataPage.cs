@@ -149,13 +149,13 @@ namespace Torvolio.PlugIns.Quantities.Export
             RoomBookExportData data = this.Data as RoomBookExportData;
             if (data != null)
             {
-                for (int i = 0; i < data.Rooms.Count; i++)
+                for (int i = 0; i < data.RoomGuids.Count; i++)
                 {
-                    if (Torvolio.CyCore.Application.ActiveDocument.FindBaseObjectByGuid(data.Rooms[i]) == null)
+                    if (Torvolio.CyCore.Application.ActiveDocument.FindBaseObjectByGuid(data.RoomGuids[i]) == null)
                     {
                         // Index is decremented after removal so the element shifted into this slot
                         // is not skipped.
-                        data.Rooms.Remove(data.Rooms[i--]); // Remove not existing Rooms
+                        data.RoomGuids.Remove(data.RoomGuids[i--]); // Remove not existing Rooms
                     }
                 }
 
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.Quantities.Export
         {
             // avoid reentrance
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.Undefined;
+                return UpdateDialogDataResult.NoOperation;
             this.updatingDialogData = true;
 
             RoomBookExportData data = this.Data as RoomBookExportData;
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 // The flag must be cleared on this early return too, or every later call would
                 // return Undefined.
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             
             // nothing to do here, data is handled directly          
@@ -189,11 +189,11 @@ namespace Torvolio.PlugIns.Quantities.Export
             UpdateDialogDataResult result;
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.Success;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
-                result = UpdateDialogDataResult.Initialized;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
 
             this.updatingDialogData = false;
@@ -240,7 +240,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                         roomNode.Override.NodeStyle = NodeStyle.CheckBox;
                         roomNode.Tag = room;
 
-                        if ((data != null) && (data.Rooms.Contains(room.ObjectGuid)))
+                        if ((data != null) && (data.RoomGuids.Contains(room.ObjectGuid)))
                         {
                             roomNode.CheckedState = CheckState.Checked;
                         }
@@ -279,7 +279,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                         roomNode.Override.NodeStyle = NodeStyle.CheckBox;
                         roomNode.Tag = room;
 
-                        if ((data != null) && (data.Rooms.Contains(room.ObjectGuid)))
+                        if ((data != null) && (data.RoomGuids.Contains(room.ObjectGuid)))
                         {
                             roomNode.CheckedState = CheckState.Checked;
                         }
@@ -393,11 +393,11 @@ namespace Torvolio.PlugIns.Quantities.Export
             {
                 if (node.CheckedState != CheckState.Checked)
                 {
-                    data.Rooms.Remove(room.ObjectGuid);
+                    data.RoomGuids.Remove(room.ObjectGuid);
                 }
-                else if (!data.Rooms.Contains(room.ObjectGuid))
+                else if (!data.RoomGuids.Contains(room.ObjectGuid))
                 {
-                    data.Rooms.Add(room.ObjectGuid);
+                    data.RoomGuids.Add(room.ObjectGuid);
                 }
             }
 

@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             }
             else
             {
-                InitializePage();
+                InitializeComponent();
             }
         }
 
@@ -158,7 +158,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 {
                     // After a Remove the index is stepped back with i--, so the element that moved
                     // into slot i is checked too.
-                    BaseObject roomObj = Torvolio.CyCore.Application.ActiveDocument.FindBaseObjectByGuid(rbxd.RoomGuids[i]);
+                    IBaseObject roomObj = Torvolio.CyCore.Application.ActiveDocument.FindBaseObjectByGuid(rbxd.RoomGuids[i]);
                     if (roomObj == null)
                         rbxd.RoomGuids.Remove(rbxd.RoomGuids[i--]);
                 }
@@ -171,13 +171,13 @@ namespace Torvolio.PlugIns.Quantities.Export
         {
             // Re-entry guard: writing the checkboxes can raise change events that call back into
             // this method.
-            if (updatingDialogData) return UpdateDialogDataResult.Unknown;
+            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
             updatingDialogData = true;
             RoomBookDIN277ExportData rbd = Data as RoomBookDIN277ExportData;
             if (rbd == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.NoProps;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
 
@@ -187,13 +187,13 @@ namespace Torvolio.PlugIns.Quantities.Export
             // the controls.
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.OK;
+                result = UpdateDialogDataResult.DataValidated;
                 rbd.ShowArea = cbShowArea.Checked;
                 rbd.ShowVolume = cbShowVolume.Checked;
             }
             else
             {
-                result = UpdateDialogDataResult.UpdatedDefaults;
+                result = UpdateDialogDataResult.DialogUpdated;
                 cbShowArea.Checked = rbd.ShowArea;
                 cbShowVolume.Checked = rbd.ShowVolume;
 
@@ -206,7 +206,7 @@ namespace Torvolio.PlugIns.Quantities.Export
         public override void PostInitialize()
         {
             base.PostInitialize();
-            InitializePage();
+            InitializeComponent();
         }
 
         /// <summary>

@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.Quantities.Export
         public RoomInfo(BRoom room)
         {
             AreaResult result =
-                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.Floor));
+                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.FloorArea));
             if (result != null)
             {
                 this.areaFloor = result.Area;
@@ -41,29 +41,29 @@ namespace Torvolio.PlugIns.Quantities.Export
             }
             // Volumes are read even when the matching area result is null; a missing area result
             // leaves the area at 0 and its formula null.
-            this.volumeContour = room.GetVolume(new object[] { BRoom.VolumeType.Contour });
+            this.volumeContour = room.GetVolume(new object[] { BRoom.VolumeType.ContourVolume });
 
             result =
-                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.Din277));
+                room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.Din277NetAreaSum));
             if (result != null)
             {
                 this.areaDin277 = result.Area;
                 this.areaFormulaDin277 = result.Formula;
             }
-            this.volumeDin277 = room.GetVolume(new object[] { BRoom.VolumeType.Din277 });
-            VolumeResult vresult = room.GetVolumeResult(BRoom.VolumeType.Din277);
+            this.volumeDin277 = room.GetVolume(new object[] { BRoom.VolumeType.Din277NetVolume });
+            VolumeResult vresult = room.GetVolumeResult(BRoom.VolumeType.Din277NetVolume);
             if (vresult != null)
             {
                 this.volumeFormulaDin277 = vresult.Formula;
             }
 
-            TableV2.SubSelection sub = AECManager.AecTables.FindCategory(room.AreaProps.AreaTypeEntry);
+            CyConfigCategory sub = AECManager.AecTables.FindCategory(room.AreaProps.AreaTypeEntry);
             // Throws if the room's area type has no category or the category lacks the option.
             CyConfigOption typeOption = sub.Options["LocalizedName"];
 
             this.bounds = room.AreaProps.Bounds;
 
-            result = room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.WoFlV));
+            result = room.GetAreaResult((BRoom.AreaType)(BRoom.AreaType.WoFlVArea));
             if (result != null)
             {
                 RoomAreaProperties areaProps = room.Properties.GetTypedObject(

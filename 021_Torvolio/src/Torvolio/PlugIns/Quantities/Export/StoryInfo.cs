@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 double sum = 0;
                 foreach (RoomInfo roomInfo in this.roomListDin277)
                 {
-                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.Enclosed)
+                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.TypeA)
                     {
                         sum += roomInfo.AreaDin277;
                     }
@@ -139,7 +139,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 double sum = 0;
                 foreach (RoomInfo roomInfo in this.roomListDin277)
                 {
-                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.Shown)
+                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.TypeB)
                     {
                         sum += roomInfo.AreaDin277;
                     }
@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 double sum = 0;
                 foreach (RoomInfo roomInfo in this.roomListDin277)
                 {
-                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.Unbounded)
+                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.TypeC)
                     {
                         sum += roomInfo.AreaDin277;
                     }

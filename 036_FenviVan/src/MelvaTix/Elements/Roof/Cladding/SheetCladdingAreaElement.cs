@@ -311,8 +311,8 @@ namespace FenviVan.MelvaTix.Elements.Roof.Cladding
         {
             try
             {
-                Matrix34 creaseMatr = creaseEle.LocalMatrix;
-                Matrix34 creaseInvMatr = creaseEle.InvLocalMatrix;
+                Matrix34 creaseMatr = creaseEle.CreaseMatrix;
+                Matrix34 creaseInvMatr = creaseEle.MatrixToLocal;
                 BaseObjectCollList assemblyColl = new BaseObjectCollList();
                 // Without an enclosing roof shape there is no level or material source. The result
                 // is then an empty list.
