@@ -81,6 +81,15 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// A custom view was made for the foil (DocumentManager.NewCustomView): the foil is that view's foil.
+		/// </summary>
+		public override void OnCustomViewCreation(IView view)
+		{
+			base.OnCustomViewCreation(view);
+			this.view = view;
+		}
+
+		/// <summary>
 		/// The image of the foil in the project tree; null for the default one.
 		/// </summary>
 		public virtual Image CreateTreeImage()

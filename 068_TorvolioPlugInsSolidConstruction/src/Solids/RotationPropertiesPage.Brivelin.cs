@@ -44,7 +44,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             	this.preInitSize = ((System.Drawing.Size)(resources.GetObject("$this.Size")));
                 this.preInitText = resources.GetString("$this.Text");
             }
-            else  InitializeComponent();
+            else  InitializeControls();
             
         }
         
@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
         {
             base.PostInitialize();
             
-            InitializeComponent();
+            InitializeControls();
         }
         
         protected override void OnInitDialogPage(object sender, Torvolio.CyGUI.Base.CyInitDialogEventArgs e)
@@ -79,7 +79,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             if (this.updatingDialogData)  return 0;
                  
             Torvolio.CySolid.Csg.CsgNodeRotation node = this.treeNode as Torvolio.CySolid.Csg.CsgNodeRotation;
-            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.ErrorCancel;
+            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid;
             
             this.updatingDialogData = true;
             try
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     this.numSegments.Value = node.Segments;
                     this.numAngle.Value    = node.Angle;
                     
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.Ok;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
                 }
                 else
                 {
@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     node.Segments = (int)this.numSegments.Value;
                     node.Angle    = this.numAngle.Value;
 
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.NeedUpdateView;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
                 }
             }
             finally  { this.updatingDialogData = false; }

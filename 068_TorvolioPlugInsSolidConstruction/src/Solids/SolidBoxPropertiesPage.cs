@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // half-set values back into the node.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.Failure;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             CsgNodeBox boxNode = treeNode as CsgNodeBox;
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // TreeNode is set; in either case nothing is copied.
             if (solidProps == null || boxNode == null)
             {
-                return UpdateDialogDataResult.NoAction;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             updatingDialogData = true;
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     numDepth.Value = boxNode.Depth;
                     numHeight.Value = boxNode.Height;
 
-                    return UpdateDialogDataResult.LoadDataToUI;
+                    return UpdateDialogDataResult.DialogUpdated;
                 }
 
                 boxNode.Name = txtName.Text;
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                 boxNode.Depth = numDepth.Value;
                 boxNode.Height = numHeight.Value;
 
-                return UpdateDialogDataResult.StoreDataFromUI;
+                return UpdateDialogDataResult.DataValidated;
             }
             finally
             {

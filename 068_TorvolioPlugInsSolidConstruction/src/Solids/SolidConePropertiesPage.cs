@@ -55,14 +55,14 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 				this.preInitSize = (System.Drawing.Size)resources.GetObject("$this.Size");
 				this.preInitText = resources.GetString("$this.Text");
 			}
-			else InitializePage();
+			else InitializeComponent();
 		}
 
 		public override void PostInitialize()
 		{
 			base.PostInitialize();
 
-			InitializePage();
+			InitializeComponent();
 		}
 
 		protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
@@ -79,11 +79,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.DataNotUpdated;
+				return UpdateDialogDataResult.NoOperation;
 
 			CsgNodeCone node = this.treeNode as CsgNodeCone;
 			if ((this.solidProps == null) || (node == null))
-				return UpdateDialogDataResult.NoSuitableData;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			this.updatingDialogData = true;
 			try
@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					this.numHeight.Value = node.Height;
 					this.numSegments.Value = node.Segments;
 
-					return UpdateDialogDataResult.DialogDataUpdated;
+					return UpdateDialogDataResult.DialogUpdated;
 				}
 				else
 				{
@@ -123,7 +123,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					node.Height = this.numHeight.Value;
 					node.Segments = (int)this.numSegments.Value;
 
-					return UpdateDialogDataResult.DataUpdated;
+					return UpdateDialogDataResult.DataValidated;
 				}
 			}
 			finally
@@ -259,7 +259,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			resources.ApplyResources(this.numBottomRadius, "numBottomRadius");
 			this.numBottomRadius.MinValue = 0.001D;
 			this.numBottomRadius.Name = "numBottomRadius";
-			this.numBottomRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numBottomRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblButtomRadius
 			// 
@@ -272,7 +272,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.MinValue = 0.001D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblHeight
 			// 
@@ -303,7 +303,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			this.numTopRadius.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numTopRadius, "numTopRadius");
 			this.numTopRadius.Name = "numTopRadius";
-			this.numTopRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numTopRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblSegments
 			// 

@@ -135,7 +135,7 @@ public class SolidConstructionPropertiesPage : CyUserDialogPage
 			// Clearing the selected node before raising NodeSelected tells listeners that no CSG
 			// node is selected while this page is shown.
 			sp.SelectedNode = null;
-			OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.NodeSelected, psea));
+			OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.VisualHelperChanged, psea));
 		}
 	}
 	#endregion //Constructor, Init
@@ -151,14 +151,14 @@ public class SolidConstructionPropertiesPage : CyUserDialogPage
 		// Guards against re-entry when setting chkShowMaterial.Checked raises CheckedChanged,
 		// which leads back into an update.
 		if (updatingDialogData)
-			return UpdateDialogDataResult.InvalidArgument;
+			return UpdateDialogDataResult.NoOperation;
 
 		// This local shadows the field and reads Data again, so this method still works before
 		// OnInitDialogPage has set the field.
 		SolidConstructionProperties sp = Data as SolidConstructionProperties;
 
 		if (sp == null)
-			return UpdateDialogDataResult.InvalidParameter;
+			return UpdateDialogDataResult.DataTypeInvalid;
 
 		updatingDialogData = true;
 
@@ -170,13 +170,13 @@ public class SolidConstructionPropertiesPage : CyUserDialogPage
 			
 				// Writing to the data returns UpdateStructures, which asks the caller to rebuild
 				// structures; reading into the controls returns ok.
-				return UpdateDialogDataResult.UpdateStructures;
+				return UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
 				chkShowMaterial.Checked = sp.ShowMaterial;
 			
-				return UpdateDialogDataResult.ok;
+				return UpdateDialogDataResult.DialogUpdated;
 			}
 		}
 		finally

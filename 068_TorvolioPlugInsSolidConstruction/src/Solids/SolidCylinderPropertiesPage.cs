@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // half-set values back into the node.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.Failure;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             CsgNodeCylinder cylNode = treeNode as CsgNodeCylinder;
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // TreeNode is set; in either case nothing is copied.
             if (solidProps == null || cylNode == null)
             {
-                return UpdateDialogDataResult.NoAction;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             updatingDialogData = true;
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     numHeight.Value = cylNode.Height;
                     numSegments.Value = cylNode.Segments;
 
-                    return UpdateDialogDataResult.LoadDataToUI;
+                    return UpdateDialogDataResult.DialogUpdated;
                 }
 
                 cylNode.Name = txtName.Text;
@@ -146,7 +146,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                 // the editor cannot show.
                 cylNode.Segments = (int)numSegments.Value;
 
-                return UpdateDialogDataResult.StoreDataFromUI;
+                return UpdateDialogDataResult.DataValidated;
             }
             finally
             {

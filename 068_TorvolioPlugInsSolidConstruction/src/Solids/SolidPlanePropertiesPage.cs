@@ -109,14 +109,14 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			}
 			else
 			{
-				InitializePage();
+				InitializeComponent();
 			}
 		}
 
 		public override void PostInitialize()
 		{
 			base.PostInitialize();
-			InitializePage();
+			InitializeComponent();
 		}
 
 		protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
@@ -136,13 +136,13 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		{
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.Nothing;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			CsgNodePlane csgNodePlane = treeNode as CsgNodePlane;
 			// Returns Canceled before init or when no plane node is set.
 			if (solidProps == null || csgNodePlane == null)
 			{
-				return UpdateDialogDataResult.Canceled;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					numWidth.Value = csgNodePlane.Width;
 					numDepth.Value = csgNodePlane.Depth;
 					numHeight.Value = csgNodePlane.Height;
-					result = UpdateDialogDataResult.Display;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 				else
 				{
@@ -170,7 +170,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					csgNodePlane.Width = numWidth.Value;
 					csgNodePlane.Depth = numDepth.Value;
 					csgNodePlane.Height = numHeight.Value;
-					result = UpdateDialogDataResult.Data;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 				// Shows the normal to three decimals, e.g. 0/0/-1 becomes "x/y/z 0.000 / 0.000 /
 				// -1.000".

@@ -51,7 +51,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 				preInitText = rm.GetString("$this.Text");
 			}
 			else {
-				InitializeControls();
+				InitializeComponent();
 			}
 		}
 
@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			// The base runs first, and then the controls are built. This completes the deferred
 			// setup for pages created with preInitialize set to true.
 			base.PostInitialize();
-			InitializeControls();
+			InitializeComponent();
 		}
 
 		/// <summary>
@@ -92,11 +92,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			// Control events raised by the writes below can call back into this method. The flag
 			// makes any such nested call return Unchanged, so it does no work.
 			if (updatingDialogData) {
-				return UpdateDialogDataResult.Unchanged;			// Prevent deep recursions.
+				return UpdateDialogDataResult.NoOperation;			// Prevent deep recursions.
 			}
 			CsgNodePyramid node = treeNode as CsgNodePyramid;
 			if (solidProps == null || node == null) {
-				return UpdateDialogDataResult.Inaccessible;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			// This flag is reset in the finally block, so an exception thrown by a setter cannot
 			// leave the page stuck ignoring updates.
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					node.Width = numWidth.Value;
 					node.Depth = numDepth.Value;
 					node.Height = numHeight.Value;
-					return UpdateDialogDataResult.ChangedModel;
+					return UpdateDialogDataResult.DataValidated;
 				}
 				else {							// Update dialog from node.
 					txtName.Text = node.Name;
@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					numWidth.Value = node.Width;
 					numDepth.Value = node.Depth;
 					numHeight.Value = node.Height;
-					return UpdateDialogDataResult.ChangedPage;
+					return UpdateDialogDataResult.DialogUpdated;
 				}
 			}
 			finally {
@@ -245,7 +245,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numWidth, "numWidth");
 			this.numWidth.MinValue = 0.001D;
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = NumericValueType.Distance;
+			this.numWidth.ValueType = NumericValueType.Length;
 			// 
 			// lblWidth
 			// 
@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numDepth, "numDepth");
 			this.numDepth.MinValue = 0.001D;
 			this.numDepth.Name = "numDepth";
-			this.numDepth.ValueType = NumericValueType.Distance;
+			this.numDepth.ValueType = NumericValueType.Length;
 			// 
 			// lblDepth
 			// 
@@ -271,7 +271,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.MinValue = 0.001D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = NumericValueType.Distance;
+			this.numHeight.ValueType = NumericValueType.Length;
 			// 
 			// lblHeight
 			// 

@@ -49,14 +49,14 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 				this.preInitSize = (System.Drawing.Size)resources.GetObject("$this.Size");
 				this.preInitText = resources.GetString("$this.Text");
 			}
-			else InitializePage();
+			else InitializeComponent();
 		}
 
 		public override void PostInitialize()
 		{
 			base.PostInitialize();
 
-			InitializePage();
+			InitializeComponent();
 		}
 
 		protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
@@ -73,11 +73,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.DataNotUpdated;
+				return UpdateDialogDataResult.NoOperation;
 
 			CsgNodeSphere node = this.treeNode as CsgNodeSphere;
 			if ((this.solidProps == null) || (node == null))
-				return UpdateDialogDataResult.NoSuitableData;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			this.updatingDialogData = true;
 			try
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					this.numVerticalSegments.Value = node.VerticalSegments;
 					this.numHorizontalSegments.Value = node.HorizontalSegments;
 
-					return UpdateDialogDataResult.DialogDataUpdated;
+					return UpdateDialogDataResult.DialogUpdated;
 				}
 				else
 				{
@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					node.VerticalSegments = (int)this.numVerticalSegments.Value;
 					node.HorizontalSegments = (int)this.numHorizontalSegments.Value;
 
-					return UpdateDialogDataResult.DataUpdated;
+					return UpdateDialogDataResult.DataValidated;
 				}
 			}
 			finally
@@ -230,7 +230,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			resources.ApplyResources(this.numRadius, "numRadius");
 			this.numRadius.MinValue = 0.001D;
 			this.numRadius.Name = "numRadius";
-			this.numRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+			this.numRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblRadius
 			// 

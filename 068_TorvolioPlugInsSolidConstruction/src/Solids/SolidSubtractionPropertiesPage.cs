@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 				// Clearing the selected node on activation, then raising a change, lets listeners
 				// react to this page being shown.
 				subtractionProps.SelectedNode = null;
-				OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.DialogPageActivated, psea));
+				OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.VisualHelperChanged, psea));
 			}
 		}
 
@@ -131,12 +131,12 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			// that come back here.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.Nothing;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			SolidSubtractionProperties solidSubtractionProperties = base.Data as SolidSubtractionProperties;
 			if (solidSubtractionProperties == null)
 			{
-				return UpdateDialogDataResult.Canceled;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -152,7 +152,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					solidSubtractionProperties.ObjectSubtraction = chkObjects.Checked;
 					solidSubtractionProperties.ObjectFoils = objectScopeSelector.Selection;
 					objectTypeSelector.GetExcludedTypes(solidSubtractionProperties.ExcludedObjectTypes);
-					result = UpdateDialogDataResult.Data;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 				else
 				{
@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					chkObjects.Checked = solidSubtractionProperties.ObjectSubtraction;
 					objectScopeSelector.Selection = solidSubtractionProperties.ObjectFoils;
 					objectTypeSelector.ExcludedTypes = solidSubtractionProperties.ExcludedObjectTypes;
-					result = UpdateDialogDataResult.Display;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 				// Enabling follows the stored flags, which in both directions match the checkboxes
 				// by now, so a cleared box disables its scope and type controls.

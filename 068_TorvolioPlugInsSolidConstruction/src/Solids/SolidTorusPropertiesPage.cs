@@ -51,7 +51,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 				preInitText = rm.GetString("$this.Text");
 			}
 			else {
-				InitializeControls();
+				InitializeComponent();
 			}
 		}
 
@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 		/// </summary>
 		public override void PostInitialize() {
 			base.PostInitialize();
-			InitializeControls();
+			InitializeComponent();
 		}
 
 		/// <summary>
@@ -88,11 +88,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			// Control events raised by the writes below can re-enter this method. The flag makes
 			// any such call return Unchanged.
 			if (updatingDialogData) {
-				return UpdateDialogDataResult.Unchanged;			// Prevent deep recursions.
+				return UpdateDialogDataResult.NoOperation;			// Prevent deep recursions.
 			}
 			CsgNodeTorus node = treeNode as CsgNodeTorus;
 			if (solidProps == null || node == null) {
-				return UpdateDialogDataResult.Inaccessible;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			updatingDialogData = true;
 			try {
@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					node.TorusSegments = (int)numTorusSegments.Value;
 					// numSegments feeds TubeSegments, while numTorusSegments feeds TorusSegments.
 					node.TubeSegments = (int)numSegments.Value;
-					return UpdateDialogDataResult.ChangedModel;
+					return UpdateDialogDataResult.DataValidated;
 				}
 				else {							// Update dialog from node.
 					txtName.Text = node.Name;
@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					numTubeRadius.Value = node.TubeRadius;
 					numTorusSegments.Value = node.TorusSegments;
 					numSegments.Value = node.TubeSegments;
-					return UpdateDialogDataResult.ChangedPage;
+					return UpdateDialogDataResult.DialogUpdated;
 				}
 			}
 			finally {
@@ -232,7 +232,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numTorusRadius, "numTorusRadius");
 			this.numTorusRadius.MinValue = 0.001D;
 			this.numTorusRadius.Name = "numTorusRadius";
-			this.numTorusRadius.ValueType = NumericValueType.Distance;
+			this.numTorusRadius.ValueType = NumericValueType.Length;
 			// 
 			// lblTorusRadius
 			// 
@@ -291,7 +291,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numTubeRadius, "numTubeRadius");
 			this.numTubeRadius.MinValue = 0.001D;
 			this.numTubeRadius.Name = "numTubeRadius";
-			this.numTubeRadius.ValueType = NumericValueType.Distance;
+			this.numTubeRadius.ValueType = NumericValueType.Length;
 			// 
 			// grpCommon
 			// 

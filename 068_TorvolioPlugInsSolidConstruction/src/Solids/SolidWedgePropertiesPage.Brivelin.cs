@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             	this.preInitSize = ((System.Drawing.Size)(resources.GetObject("$this.Size")));
                 this.preInitText = resources.GetString("$this.Text");
             }
-            else  InitializeComponent();
+            else  InitializeControls();
             
         }
         
@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
         {
             base.PostInitialize();
             
-            InitializeComponent();
+            InitializeControls();
         }
         
         protected override void OnInitDialogPage(object sender, Torvolio.CyGUI.Base.CyInitDialogEventArgs e)
@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             if (this.updatingDialogData)  return 0;
                  
             Torvolio.CySolid.Csg.CsgNodeWedge node = this.treeNode as Torvolio.CySolid.Csg.CsgNodeWedge;
-            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.ErrorCancel;
+            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid;
             
             this.updatingDialogData = true;
             try
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     this.numDepth.Value  = node.Depth;
                     this.numHeight.Value = node.Height;
                     
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.Ok;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
                 }
                 else
                 {
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     node.Depth  = this.numDepth.Value;
                     node.Height = this.numHeight.Value;
 
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.NeedUpdateView;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
                 }
             }
             finally  { this.updatingDialogData = false; }

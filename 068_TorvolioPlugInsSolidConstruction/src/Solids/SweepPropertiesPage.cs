@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
         return;
       }
 
-      this.InitializeControls ();
+      this.InitializeComponent ();
     }
 
     public override void PostInitialize()
@@ -79,7 +79,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       base.PostInitialize();
       
       // Complete component initialization
-      this.InitializeControls ();
+      this.InitializeComponent ();
     }
 
     // This is called everytime the dialog page is activated
@@ -88,7 +88,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
     {
       // Data must be solid construction properties; any other data makes this page throw before
       // the materials are loaded.
-      this.solidProps = this.Data as CyAEC.Elements.SolidConstruction.SolidProperties;
+      this.solidProps = this.Data as Torvolio.CaltaRa.Elements.SolidConstruction.SolidProperties;
       if (this.solidProps == null)
       {
         throw new BaseInvalidOperationException ("This page is intended for 'SolidConstructionProperties' only!");
@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       // change.
       if (this.updatingDialogData)
       {
-        return UpdateDialogDataResult.Unchanged;
+        return UpdateDialogDataResult.NoOperation;
       }
 
       // Without a sweep node or solid properties, nothing is read or written and NoData is
@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 
       if (this.solidProps == null || treeNode == null)
       {
-        return UpdateDialogDataResult.NoData;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
 
       // Setting control values below raises their change events, and OnWidthChanged or
@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
           this.numWidth.Value = bounds.Width;
           this.numHeight.Value = bounds.Height;
 
-          result = UpdateDialogDataResult.DataFilled;
+          result = UpdateDialogDataResult.DialogUpdated;
         }
         else
         {
@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
           treeNode.Profile.origin.x = this.numOriginX.Value;
           treeNode.Profile.origin.y = this.numOriginY.Value;
 
-          result = UpdateDialogDataResult.DataUpdated;
+          result = UpdateDialogDataResult.DataValidated;
         }
 
         // The sketch is given the node's own profile object in both directions, so later in-place
@@ -285,7 +285,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
         return;
       }
 
-      IFileTypeCategory profiles = IOManager.IOCategories[CyAEC.AECCategoryType.AECCategoryProfile];
+      IFileTypeCategory profiles = IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.AECCategoryProfile];
       if (profiles != null)
       {
         ProfileLoader loader = profiles.IORegister.FindLoaderByExtension (e.FileName) as ProfileLoader;
@@ -293,7 +293,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
         {
           // The loaded geometry is written into the node's existing profile instead of replacing
           // it. If no loader matches the file extension, nothing changes.
-          treeNode.Profile.CopyValuesFrom (loader.Load (e.FileName) as IGeo2D);
+          treeNode.Profile.CopyValuesFrom (loader.Load (e.FileName) as Profile2);
           // Loading a file changes the origin and the extents, so every profile field is refreshed
           // from the node.
           this.numOriginX.Value = treeNode.Profile.origin.x;
@@ -606,7 +606,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numHeight.MinValue = 0.001D;
       this.numHeight.Name = "numHeight";
       this.numHeight.ShowNumericDropDown = false;
-      this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+      this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
       // 
       // numWidth
       // 
@@ -615,7 +615,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numWidth.MinValue = 0.001D;
       this.numWidth.Name = "numWidth";
       this.numWidth.ShowNumericDropDown = false;
-      this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+      this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
       // 
       // lblOrigin
       // 
@@ -634,7 +634,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numOriginY.MinValue = -100D;
       this.numOriginY.Name = "numOriginY";
       this.numOriginY.ShowNumericDropDown = false;
-      this.numOriginY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+      this.numOriginY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
       // 
       // numOriginX
       // 
@@ -643,7 +643,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numOriginX.MinValue = -100D;
       this.numOriginX.Name = "numOriginX";
       this.numOriginX.ShowNumericDropDown = false;
-      this.numOriginX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+      this.numOriginX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
       // 
       // btnRotRight45
       // 

@@ -23,8 +23,8 @@ namespace FenviVan.MelvaTix.IxreTia
 				_ = info.NeighbourEdge;
 				global::Torvolio.CyRoof.CyRoofCreaseBase crease = info.ParentSurface.Crease;
 				global::Torvolio.CyRoof.CyRoofCreaseBase crease2 = info.NeighbourSurface.Crease;
-				global::Torvolio.CyNcStruct.Lib3D.RayXYZArray edges = crease.GetEdges(fnFixupCrossings: true);
-				global::Torvolio.CyNcStruct.Lib3D.RayXYZArray edges2 = crease2.GetEdges(fnFixupCrossings: true);
+				global::Torvolio.CyNcStruct.Lib3D.RayXYZArray edges = crease.GetEdges(true);
+				global::Torvolio.CyNcStruct.Lib3D.RayXYZArray edges2 = crease2.GetEdges(true);
 				global::Torvolio.CyRoof.CyRoofEdge startEdge1 = null;
 				global::Torvolio.CyRoof.CyRoofEdge startEdge2 = null;
 				global::Torvolio.CyRoof.CyRoofEdge endEdge1 = null;
@@ -161,7 +161,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					// directions. If either call fails, no start cut is placed at all.
 					if (roofCrease1.GetRafterHeadPlaneDirs(out headDir1, out offset1, out secondDir1) && roofCrease2.GetRafterHeadPlaneDirs(out headDir2, out offset2, out secondDir2))
 					{
-						new global::Torvolio.CyNcStruct.Lib3D.RayXYZ(fnClose: false, lowPoint, highPoint - lowPoint);
+						new global::Torvolio.CyNcStruct.Lib3D.RayXYZ(false, lowPoint, highPoint - lowPoint);
 						global::Torvolio.CyMath.PlanePN plane1 = null;
 						global::Torvolio.CyMath.PlanePN secondPlane1 = null;
 						global::Torvolio.CyMath.PlanePN plane2 = null;
@@ -400,7 +400,7 @@ namespace FenviVan.MelvaTix.IxreTia
 		{
 			try
 			{
-				global::Torvolio.CyNcStruct.Lib3D.RayXYZ rayXYZ = new global::Torvolio.CyNcStruct.Lib3D.RayXYZ(fnClose: true, l3.p1, l3.p2);
+				global::Torvolio.CyNcStruct.Lib3D.RayXYZ rayXYZ = new global::Torvolio.CyNcStruct.Lib3D.RayXYZ(true, l3.p1, l3.p2);
 				global::Torvolio.CyMath.Vector3 direction = global::Torvolio.CyMath.Vector3.Normalize(rayXYZ.Dir);
 				// The first search radius is a quarter of the line length, for example 2.5 for a
 				// line 10 long. Each accepted match narrows the radius to its own distance, so
@@ -501,7 +501,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				{
 					continue;
 				}
-				foreach (global::Torvolio.CyNcStruct.Lib3D.RayXYZ ray in surface.RoofSurface.GetEdges(fnFixupCrossings: true).Rays)
+				foreach (global::Torvolio.CyNcStruct.Lib3D.RayXYZ ray in surface.RoofSurface.GetEdges(true).Rays)
 				{
 					global::Torvolio.CyRoof.CyRoofEdge edge = ray.Tag as global::Torvolio.CyRoof.CyRoofEdge;
 					if (!((global::Torvolio.CyMath.Vector3)edge == (global::Torvolio.CyMath.Vector3)null) && edge.Info != null)
@@ -528,7 +528,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				{
 					continue;
 				}
-				foreach (global::Torvolio.CyNcStruct.Lib3D.RayXYZ ray in surface.RoofSurface.GetEdges(fnFixupCrossings: true).Rays)
+				foreach (global::Torvolio.CyNcStruct.Lib3D.RayXYZ ray in surface.RoofSurface.GetEdges(true).Rays)
 				{
 					global::Torvolio.CyRoof.CyRoofEdge edge = ray.Tag as global::Torvolio.CyRoof.CyRoofEdge;
 					if (!((global::Torvolio.CyMath.Vector3)edge == (global::Torvolio.CyMath.Vector3)null) && edge.Info != null)

@@ -112,7 +112,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 RayXYZ axisLeftVert, axisRightVert;
                 double leftSpace, rightSpace;
 
-                this.CreateVerticalAxis(x, selectedCreaseRays, wBox.min.x, wBox.max.x, out axisLeftVert, out axisRightVert, out leftSpace, out rightSpace);
+                this.FindNeighbourRafters(x, selectedCreaseRays, wBox.min.x, wBox.max.x, out axisLeftVert, out axisRightVert, out leftSpace, out rightSpace);
 
                 RayXYZ axisLeft = null;
                 RayXYZ axisRight = null;
@@ -127,20 +127,20 @@ namespace FenviVan.MelvaTix.IxreTia
                         axisLeft = new RayXYZ(false, new Vector3(wBox.min.x - 0.5 * z, cy, 0),
                             new Vector3(0, h0, 0), new ab.TrimmerInfo(eTrimmerLocation.left, serfaceP as CyRoofSurface));
 
-                        if (AxisCrossesWindow(axisLeft, windowPs)) { axisLeft = null; }
+                        if (PolyLineClip(axisLeft, windowPs)) { axisLeft = null; }
                     }
                     if (rightSpace > z)
                     {
                         axisRight = new RayXYZ(false, new Vector3(wBox.max.x + 0.5 * z, cy, 0),
                             new Vector3(0, h0, 0), new ab.TrimmerInfo(eTrimmerLocation.right, serfaceP as CyRoofSurface));
-                        if (AxisCrossesWindow(axisRight, windowPs)) { axisRight = null; }
+                        if (PolyLineClip(axisRight, windowPs)) { axisRight = null; }
                     }
                    
                 }
-                axisTop = this.TrimAxisToSurfaces(axisTop, serfacePs2);
-                axisBtm = this.TrimAxisToSurfaces(axisBtm, serfacePs2);
-                axisLeft = this.TrimAxisToSurfaces(axisLeft, serfacePs2);
-                axisRight = this.TrimAxisToSurfaces(axisRight, serfacePs2);
+                axisTop = this.RayClip(axisTop, serfacePs2);
+                axisBtm = this.RayClip(axisBtm, serfacePs2);
+                axisLeft = this.RayClip(axisLeft, serfacePs2);
+                axisRight = this.RayClip(axisRight, serfacePs2);
 
                 RayXYZArray selectedAxis = new RayXYZArray();
                 if (axisTop != null) { selectedAxis.Add(axisTop); }
@@ -388,7 +388,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             else if (cyRoofSurface2.Tag is ChimneyReplacementTag)
                             {
                                 Poly2 p = new Poly2(cyRoofSurface2, AxisType.XZ);
-                                if (selectedReplacements.CanConvertIntoRafters(cyRoofSurface2, seletedCreaseSurfaces))
+                                if (selectedReplacements.TryMoveHoleCoordinatesNearRafter(cyRoofSurface2, seletedCreaseSurfaces))
                                 {
 
                                     serfacePs2.Add(cyRoofSurface2); serfacePs2[serfacePs2.Count - 1].Tag = cyRoofSurface2.Tag;

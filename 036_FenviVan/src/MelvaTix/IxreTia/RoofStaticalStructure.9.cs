@@ -26,7 +26,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				// the end.
 				this.constuctAgainList = new BaseObjectCollList();
 			
-				foreach(IBaseObject roofSection in this.GetAllRoofSections())
+				foreach(IBaseObject roofSection in this.FindBeamNcNodeElementsAtDependentOfRoof())
 				{
 					AECElement aecElement = roofSection as AECElement;
 					// Solids are built before any joints are placed, so the joint steps work on

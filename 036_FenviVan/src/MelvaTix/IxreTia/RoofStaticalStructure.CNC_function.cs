@@ -740,7 +740,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     BaseObjectCollList beamTieSet = sectionRow.FindChildren(typeof (BeamTiePiece), true);
                     if (beamTieSet.Count < 1)
                         continue;
-                    Vector3 refEdgeRay = Vector3.Normalize(new RayXYZ(sectionRow.SectionProperties.Data.ReferenceEdge)
+                    Vector3 refEdgeRay = Vector3.Normalize(new RayXYZ(sectionRow.SectionProperties.Data.ReferenceEdge, null)
                         .Dir);
                     RayXYZArray rayArray2 = new RayXYZArray();
                     foreach (RayXYZ ray in rayArray.Rays)
@@ -810,7 +810,7 @@ namespace FenviVan.MelvaTix.IxreTia
         internal BaseObjectCollList FindBeamNcNodeElementsAtDependentOfRoof()
         {
             BaseObjectCollList retValue = new BaseObjectCollList();
-            foreach (IBaseObject lo in roof.FindChildren())
+            foreach (IBaseObject lo in roof.FindChildren(null, true))
             {
                 BaseObject bo = (BaseObject) lo;
                 if (!(bo is AECNcNodeElement)) continue;
@@ -820,7 +820,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 // FindBeamsAtNcNode returns true.
                 if (beamObject.IsManuel(ComponentManuelFlags.geometrical)
                     && !beamObject.IsManuel(ComponentManuelFlags.removed_CNC)
-                    && FindBeamsAtNcNode(node, null))
+                    && RemoveAutoCncClients(node, null))
                 {
                     retValue.Add(beamObject);
                 }

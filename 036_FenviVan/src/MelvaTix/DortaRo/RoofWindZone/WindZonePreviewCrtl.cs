@@ -278,7 +278,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
             {
                 // Every roof surface under the shape is searched, nested ones included. Surfaces
                 // without geometry are skipped.
-                List<IBaseObject> children = baseRoofShape.FindChildren(typeof(BaseRoofSurface), true);
+                var children = baseRoofShape.FindChildren(typeof(BaseRoofSurface), true);
                 foreach (IBaseObject child in children)
                 {
                     BaseRoofSurface surf = (BaseRoofSurface)child;

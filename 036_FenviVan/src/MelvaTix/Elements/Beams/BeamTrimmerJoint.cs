@@ -471,7 +471,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                                 BaseObjectCollList chndList = null;
                                 // getAllBChimneys fills the list by ref, so it starts as null and
                                 // may stay null.
-                                owner.getAllBChimneys(ref chndList);
+                                owner.CollectChimneys(ref chndList);
                                 if (chndList != null && chndList.Count > 0)
                                 {
                                     foreach (IBaseObject bo in chndList)

@@ -611,11 +611,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
                     BaseRoofShape roofShape = this.ParentRoofShape;
 
-                    if (roofShape != null && roofShape.RoofShapeCell != null)
+                    if (roofShape != null && roofShape.ProgressDialog != null)
                     {
                         // The progress counter of the roof shape cell goes up once per crease
                         // built, if a shape and cell exist.
-                        roofShape.RoofShapeCell.OverallValue++;
+                        roofShape.ProgressDialog.OverallValue++;
                     }
                 }
             }

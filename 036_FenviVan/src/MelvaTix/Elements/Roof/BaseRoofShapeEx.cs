@@ -600,15 +600,15 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 			try
 			{
-				// The chimneys found by projection are cached in m_chimList and searched again
+				// The chimneys found by projection are cached in roofChimneys and searched again
 				// only when newAssign is true or nothing is cached.
-				if (newAssign || this.m_chimList == null)
-					this.GetChimneysOnProjection(ref m_chimList);
-				if (m_chimList == null) return false;
-				if (m_chimList.Count < 1) return false;
+				if (newAssign || this.roofChimneys == null)
+					this.CollectChimneys(ref roofChimneys);
+				if (roofChimneys == null) return false;
+				if (roofChimneys.Count < 1) return false;
 
 				BaseObjectCollList rsList = FindChildren(typeof(BaseRoofSurface), true);
-				foreach (BaseChimney chim in m_chimList)
+				foreach (BaseChimney chim in roofChimneys)
 				{
 					Poly2 chimPoly2 = BaseRoofSurface.CalcXYPoly(chim);
 

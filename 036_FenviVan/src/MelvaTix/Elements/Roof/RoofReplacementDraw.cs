@@ -345,7 +345,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					{
 						// If the shape has no style yet, a construction layer is created from the
 						// default crease thickness and stored, so later calls reuse it.
-						if (baseRS.RoofShapeStyle == null)
+						if (baseRS.roofHelpLayer == null)
 						{
 							double roofProp_Def_Crease_ConstrTh = Roof.RoofProps.DefaultCrease.ConstructionThickness;
 							CyRoofLayerProperties layerProp = new CyRoofLayerProperties();
@@ -357,11 +357,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
 								, roofProp_Def_Crease_ConstrTh
 								, true);
 							cRS = Roof.CreateLayer(rs);
-							baseRS.RoofShapeStyle = cRS;
+							baseRS.roofHelpLayer = cRS;
 						}
 						else
 						{
-							cRS = baseRS.RoofShapeStyle;
+							cRS = baseRS.roofHelpLayer;
 						}
 					}
 

@@ -209,7 +209,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				{
 					// Pushes the dialog values into the shape before its sections are read, so the
 					// preview shows the edited state.
-					originalShape.ApplyPropertiesToRoofShape(this);
+					originalShape.ApplyDataToRoofShape(this);
 
 					RoofStyleProperties roofProps = new RoofStyleProperties(this);
 					// The copy starts with the sections of this object; they are cleared so that
@@ -246,7 +246,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					BaseRoofShape originalShape = the_roofBuffer;
 					if (originalShape != null)
 					{
-						originalShape.ApplyPropertiesToRoofShape(this);
+						originalShape.ApplyDataToRoofShape(this);
 						// Assumes the preview was built by createPreview, so RoofProps is a
 						// RoofStyleProperties.
 						RoofStyleProperties roofProps = previewElement.RoofProps as RoofStyleProperties;
@@ -478,7 +478,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					{
 						roofShape.SetAsPreview(true);
 
-						roofShape.ApplyPropertiesToRoofShape(this);
+						roofShape.ApplyDataToRoofShape(this);
 						(previewElement.RoofProps as RoofStyleProperties).RoofSections.Clear();
 						roofShape.RebuildSurfaces(true);
 

@@ -298,7 +298,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
     {
       Vector3 checkPoint3 = new Vector3(point);
 
-      if (!RoofSurface.IsPointInside(checkPoint3, useXY: true))
+      if (!RoofSurface.IsPointInside(checkPoint3))
         return null;
 
       if (IsPointInListXY(areaF, checkPoint3))
@@ -456,7 +456,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         // First pass: the zone depth of every edge. The second pass needs all of them, because
         // corner cut-offs read the depth of the edge before or after. Heights are later looked up
         // by surface point index, so edge order must match point order.
-        RayXYZArray edges = RoofSurface.GetEdges();
+        RayXYZArray edges = RoofSurface.GetEdges(true);
         int index = 0;
         double[] bJump = new double[edges.Rays.Count + 1];
         foreach (RayXYZ ray in edges.Rays)
@@ -761,7 +761,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
           var edge = neighbourWindZone.RoofSurface.FindEdge(2, ray.Org, useTol: 0.001);
           if (edge == null)
             edge = neighbourWindZone.RoofSurface.FindEdge(2, ray.End, useTol: 0.001);
-          var edgeRay = new RayXYZ(doSort: true, org: edge, end: edge.NextEdge);
+          var edgeRay = new RayXYZ(true, edge, edge.NextEdge);
           var begin = RoofSurface.FindEdge(4, edgeRay.Org, 0.000001) != null;
           var end = RoofSurface.FindEdge(4, edgeRay.End, 0.000001) != null;
 
@@ -847,7 +847,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
           var edge = neighbourWindZone.RoofSurface.FindEdge(2, ray.Org, useTol: 0.001);
           if (edge == null)
             edge = neighbourWindZone.RoofSurface.FindEdge(2, ray.End, useTol: 0.001);
-          var edgeRay = new RayXYZ(doSort: true, org: edge, end: edge.NextEdge);
+          var edgeRay = new RayXYZ(true, edge, edge.NextEdge);
           var begin = RoofSurface.FindEdge(4, edgeRay.Org, 0.000001) != null;
           var end = RoofSurface.FindEdge(4, edgeRay.End, 0.000001) != null;
 
@@ -1955,7 +1955,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
       // CreateVisuMaterials check for null.
       get
       {
-        foreach (BaseObjectProp prop in objectProps)
+        foreach (object prop in objectProps)
         {
           if (prop is RoofWindZoneProperties)
             return prop as RoofWindZoneProperties;
