@@ -228,5 +228,39 @@ namespace Torvolio.CyRoof
       }
       return layer;
     }
+  
+    /// <summary>
+    /// A layer like CreateLayer(baseRoof, distance, props), with its own distance for each crease
+    /// of the base roof: distances holds CyRoofLayerDistance entries naming the base roof's crease;
+    /// a crease without an entry stays where it is.
+    /// </summary>
+    public static CyRoofStyle CreateLayer(CyRoofStyle baseRoof, ArrayList distances, CyRoofLayerProperties props)
+    {
+      CyRoofStyle layer = CloneLayerAndInit(baseRoof, props ?? new CyRoofLayerProperties());
+      for (int i = 0; i < layer.GetSectionCount(); i++)
+      {
+        CyRoofSection section = layer.GetSection(i);
+        for (int j = 0; j < section.GetCreaseCount(); j++)
+        {
+          CyRoofCreaseBase crease = section.GetCrease(j);
+          CyRoofCreaseBase baseCrease = baseRoof.GetSection(i).GetCrease(j);
+          foreach (object entry in distances)
+          {
+            CyRoofLayerDistance distance = entry as CyRoofLayerDistance;
+            if (distance != null && distance.creaseReference == baseCrease && !crease.IsVerge)
+            {
+              crease.Height = crease.Height + distance.distance / Math.Cos(crease.Pitch);
+              break;
+            }
+          }
+        }
+      }
+      if (!layer.ComputeRoof())
+      {
+        layer.Dispose();
+        return null;
+      }
+      return layer;
+    }
   }
 }

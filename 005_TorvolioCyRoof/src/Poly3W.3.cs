@@ -26,6 +26,17 @@ namespace Torvolio.CyRoof
       return Clip(Poly2Clipper.OperationType.Union, polys, new Poly3List());
     }
 
+    /// <summary>
+    /// What is left of basePoly when the polygons of cut are taken away (all in basePoly's
+    /// plane), as polygons in that plane; empty when nothing is left.
+    /// </summary>
+    public static Poly3List Difference(Poly3 basePoly, Poly3List cut)
+    {
+      Poly3List subject = new Poly3List();
+      subject.Add(basePoly);
+      return Clip(Poly2Clipper.OperationType.Difference, subject, cut);
+    }
+
     static Poly3List Clip(Poly2Clipper.OperationType operation, Poly3List subject, Poly3List clip)
     {
       if (subject == null || subject.Count == 0)

@@ -2739,7 +2739,8 @@ namespace Torvolio.CyCatalog
       {
         case CatalogCategoryType.Objects:
         case CatalogCategoryType.AECElements:
-          return IOManager.IORegistry[ CyFileType.Object ].LoadableFileTypes;
+          // the object files' (.cyg) loader is registered under the mesh type (SceneManager.StartupInitialize)
+          return IOManager.IORegistry[ CyFileType.Mesh ].LoadableFileTypes;
         case CatalogCategoryType.Textures:
         case CatalogCategoryType.Backgrounds:
         case CatalogCategoryType.NormalMaps:

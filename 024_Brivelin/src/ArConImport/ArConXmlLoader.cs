@@ -3,25 +3,25 @@ using System.Collections.Generic;
 using System.Xml;
 using System.Xml.XPath;
 
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Collections;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyAEC.Elements.Layer;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
-using Brivelin.CyAEC.Elements.Openings;
-using Brivelin.CyAEC.Elements.Support;
-using Brivelin.CyAEC.Elements.Terrain;
-using Brivelin.CyAEC.Elements.Wall;
-using Brivelin.CyAEC.Model;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Text;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.PrilaZo.IO;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Collections;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Layer;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
+using Torvolio.CaltaRa.Elements.Openings;
+using Torvolio.CaltaRa.Elements.Support;
+using Torvolio.CaltaRa.Elements.Terrain;
+using Torvolio.CaltaRa.Elements.Wall;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Text;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.PrilaZo.IO;
 
 using ResourceHelper = Brivelin.PlugIns.ArConXmlImport.ResourceHelper;
 
@@ -168,7 +168,7 @@ namespace ArConImport {
 					foreach(BaseWall curWall in walls) {
 						BaseWall wall = (BaseWall)curWall;
 						wall.SetPanelingThickness();
-						wall.SetInnerSegmentMatIDs();
+						wall.UpdateInnerSegmentData();
 					}
 
 					//ceiling

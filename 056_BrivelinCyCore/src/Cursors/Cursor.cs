@@ -327,6 +327,39 @@ namespace Torvolio.CyCore.Cursors
             }
         }
         /// <summary>
+        /// Adds the twelve edges of the bounds' box (drawn only with DrawCursor3D, like the
+        /// polygon). Null or empty bounds add nothing.
+        /// </summary>
+        protected void DrawBounds3D(IBounds bounds)
+        {
+            if (visuObject == null || bounds == null || bounds.Empty)
+                return;
+
+            if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCursor3D))
+                return;
+
+            Vector3 min = bounds.BoxMin;
+            Vector3 max = bounds.BoxMax;
+            Vector3[] c = new Vector3[8];
+            for (int i = 0; i < 8; ++i)
+                c[i] = new Vector3((i & 1) == 0 ? min.x : max.x, (i & 2) == 0 ? min.y : max.y, (i & 4) == 0 ? min.z : max.z);
+            for (int i = 0; i < 8; ++i)
+            {
+                for (int bit = 1; bit < 8; bit <<= 1)
+                {
+                    if ((i & bit) != 0)
+                        continue;
+                    ColoredLine3 edge = new ColoredLine3();
+                    edge.Line.p1.CopyValuesFrom(c[i]);
+                    edge.Line.p2.CopyValuesFrom(c[i | bit]);
+                    edge.Endless = false;
+                    edge.ParentNode = visuObject;
+                    visuObject.Lines3D.Add(edge);
+                }
+            }
+        }
+
+        /// <summary>
         /// This is a rectangle in the plane at the lower z of the box spanned by the tool's first
         /// point and point. The first corner is repeated so that DrawPolygon3D closes the outline.
         /// </summary>

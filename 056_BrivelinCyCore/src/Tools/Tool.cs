@@ -1704,7 +1704,10 @@ namespace Torvolio.CyCore.Tools
 						// showing; afterwards the active view gets focus back.
 						ctrl.Controls.Add(optionsControl);
 						ctrl.ClientSize = new Size(optionsControl.Width, optionsControl.Height);
-						ctrl.Show();
+						if (optionsControl.Modal)
+							ctrl.ShowDialog();
+						else
+							ctrl.Show();
 						Application.ActivateView(Application.ActiveView);
 					}
 				}

@@ -11,6 +11,7 @@ namespace Torvolio.CyCore.Tools
 	{
 		private readonly Tool parentTool;
 		private readonly bool permanent;
+		private bool modal;
 
 		public ToolOptionsControl()
 			: this(null, false)
@@ -39,6 +40,15 @@ namespace Torvolio.CyCore.Tools
 		public bool Permanent
 		{
 			get { return this.permanent; }
+		}
+
+		/// <summary>
+		/// A modal control is shown in a modal options window: the tool waits until it is closed.
+		/// </summary>
+		public bool Modal
+		{
+			get { return this.modal; }
+			set { this.modal = value; }
 		}
 
 		/// <summary>

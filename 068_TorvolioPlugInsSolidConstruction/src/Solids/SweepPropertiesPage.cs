@@ -285,7 +285,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
         return;
       }
 
-      IFileTypeCategory profiles = IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.AECCategoryProfile];
+      IFileTypeCategory profiles = IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.Profiles];
       if (profiles != null)
       {
         ProfileLoader loader = profiles.IORegister.FindLoaderByExtension (e.FileName) as ProfileLoader;

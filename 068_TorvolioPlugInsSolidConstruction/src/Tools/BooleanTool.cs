@@ -36,16 +36,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         /// <param name="subject">First operand, may be null</param>
         public BooleanTool(Document doc, BFoil foil, BooleanOperation booleanOperation, BaseSolidConstruction subject) : base(doc, foil, GetUndoText(booleanOperation))
         {
-            exclusivityMode = ExclusiveMode.ExclusiveToSplines;
+            exclusivityMode = ExclusiveMode.Exclusive;
             operation = booleanOperation;
             // Merge may collect many operands, so the list starts with room for 8; other
             // operations take a single second operand.
             otherOperands = new List<BaseSolidConstruction>(booleanOperation == Torvolio.CySolid.Csg.BooleanOperation.Merge ? 8 : 1);
-            if (booleanOperation == Torvolio.CySolid.Csg.BooleanOperation.Merge)
-            {
-                // Holding Shift lets Merge keep adding operands before performing the operation.
-                flags |= ToolFlags.AllowShift;
-            }
             detectionArgs.IncludeTypes.Add(typeof(BaseSolidConstruction));
             cursor = new CursorChooseSolid(this);
             // The cursor's own 3D node is ignored by hit detection so it cannot be picked as an
@@ -68,11 +63,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             Result result = base.Finish(aborted);
 
             // The operation runs only on a normal finish; if it cannot run yet the tool stays
-            // active by returning Result.None.
+            // active by returning Result.GoOn.
             if (!aborted)
             {
-                if (!PerformOperation()) return Result.None;
-                return Result.Finish;
+                if (!PerformOperation()) return Result.GoOn;
+                return Result.Done;
             }
 
             return result;
@@ -82,11 +77,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         {
             Result result = base.TransferPoint(point);
 
-            if ((NeedsOperand || AddsOperand) && result == Result.ObjectFound)
+            if ((NeedsOperand || AddsOperand) && result == Result.Object)
             {
                 var processed = resultingObject as BaseSolidConstruction;
                 if (processed == null)
-                    return Result.None;
+                    return Result.GoOn;
 
                 // First operand
                 if (firstOperand == null)
@@ -112,10 +107,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             if (NeedsOperand || AddsOperand)
             {
                 UpdateCursor();
-                return Result.None;
+                return Result.GoOn;
             }
-            if (!PerformOperation()) return Result.None;
-            return Result.Finish;
+            if (!PerformOperation()) return Result.GoOn;
+            return Result.Done;
         }
 
         /// <summary>
@@ -140,10 +135,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Result.Finish)
+            if (result == Result.Done)
             {
-                if (!PerformOperation()) return Result.None;
-                return Result.Finish;
+                if (!PerformOperation()) return Result.GoOn;
+                return Result.Done;
             }
             return result;
         }
@@ -193,7 +188,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 return false;
 
             // Lock all views during the operation
-            var documentLocked = document.DisableAllViewMans(ViewManEnableToggleFlags.Live);
+            var documentLocked = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
 
             try
             {
@@ -241,21 +236,21 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 string newText = $"{undoText} ({stepText} 1//2)";
                 // Removal and insertion are two separate undo entries, labelled as steps 1 and 2
                 // of the same tool.
-                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Delete, newText, null, false);
+                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, newText, null, false);
 
                 // Remove operand objects from document
-                document.Remove(firstOperand, Document.UndoMode.WithUndo);
+                document.Remove(firstOperand, Document.UndoMode.CreateItem);
 
                 foreach (BaseSolidConstruction item in otherOperands)
                 {
-                    document.Remove(item, Document.UndoMode.WithUndo);
+                    document.Remove(item, Document.UndoMode.CreateItem);
                 }
 
                 document.DocUndoManager.CloseEntry();
                 
                 // Insert operation result
-                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert, $"{undoText} ({stepText} 2//2)", null, false);
-                document.Insert(newOp, foil, Document.UndoMode.WithUndo);
+                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, $"{undoText} ({stepText} 2//2)", null, false);
+                document.Insert(newOp, foil, Document.UndoMode.CreateItem);
                 document.DocUndoManager.CloseEntry();
             }
             finally
@@ -300,7 +295,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                     return ResourceHelper.GetString("strEditObjectsUnion");
                 case BooleanOperation.Intersection:
                     return ResourceHelper.GetString("strEditObjectsIntersection");
-                case BooleanOperation.Subtraction:
+                case BooleanOperation.Difference:
                     return ResourceHelper.GetString("strEditObjectsDifference");
                 default:
                     // Operations not listed get an empty undo text.

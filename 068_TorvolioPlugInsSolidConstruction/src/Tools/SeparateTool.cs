@@ -43,7 +43,7 @@ public class SeparateTool : ToolChooseObject {
     public SeparateTool(Document doc, BFoil foil, bool dissolve)
         : base(doc, foil, ResourceHelper.GetString("strEditObjectsSeparate")) {
         // Selecting the operand must not lock out other tools, so no exclusive mode is requested.
-        exclusivityMode = ExclusiveMode.None;
+        exclusivityMode = ExclusiveMode.Nestable;
 
         this.dissolve = dissolve;
         // Only solid constructions are offered by the object detection, so a hit always yields a
@@ -65,7 +65,7 @@ public class SeparateTool : ToolChooseObject {
         // The base tool performs the hit test; only a ResultingObject result carries an object
         // worth taking as operand.
         Tool.Result res = base.TransferPoint(point);
-        if (NeedsOperand && res == Result.ResultingObject) {
+        if (NeedsOperand && res == Result.Object) {
             // the base tool found a suitable object
             operand = resultingObject as BaseSolidConstruction;
         }
@@ -73,7 +73,7 @@ public class SeparateTool : ToolChooseObject {
         // While no operand has been found, every click keeps the tool waiting and reports side
         // effects only.
         if (NeedsOperand) {
-            return Result.HadSideEffects;
+            return Result.GoOn;
         } else {
             // The hover highlight is dropped before the operand is replaced by new objects.
             CurrentObject = null;
@@ -81,9 +81,9 @@ public class SeparateTool : ToolChooseObject {
             // A false return (unsupported tree or missing document) still reports side effects, so
             // the tool stays active rather than ending.
             if (dissolve ? DoDissolving(operand) : DoSeparation(operand)) {
-                return Result.ObjectTransferred;
+                return Result.Done;
             }
-            return Result.HadSideEffects;
+            return Result.GoOn;
         }
     }
 
@@ -165,14 +165,14 @@ public class SeparateTool : ToolChooseObject {
             string separateStep = ResourceHelper.GetString("strToolStep");
             string separateUndoText = ResourceHelper.GetString("strEditObjectsSeparate");
             string undoSubject1 = string.Format("{0} ({1} 1//2)", separateUndoText, separateStep);
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, undoSubject1);
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoSubject1);
             // The original is removed before the parts are inserted, so the original and its parts
             // never exist in the document at the same time.
-            doc.Remove(subject, Document.UndoMode.UndoAndRedo);
+            doc.Remove(subject, Document.UndoMode.CreateItem);
             doc.DocUndoManager.CloseEntry();
 
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2//2)", separateUndoText, separateStep));
-            doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", separateUndoText, separateStep));
+            doc.Insert(separatedObjects, foil, Document.UndoMode.CreateItem);
             doc.DocUndoManager.CloseEntry();
         } finally {
             if (wasEnabled) {
@@ -240,12 +240,12 @@ public class SeparateTool : ToolChooseObject {
             string dissolveStep = ResourceHelper.GetString("strToolStep");
             string dissolveUndoText = ResourceHelper.GetString("strEditObjectsDissolve");
             string undoSubject1 = string.Format("{0} ({1} 1//2)", dissolveUndoText, dissolveStep);
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, undoSubject1);
-            doc.Remove(subject, Document.UndoMode.UndoAndRedo);
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoSubject1);
+            doc.Remove(subject, Document.UndoMode.CreateItem);
             doc.DocUndoManager.CloseEntry();
 
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2//2)", dissolveUndoText, dissolveStep));
-            doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", dissolveUndoText, dissolveStep));
+            doc.Insert(separatedObjects, foil, Document.UndoMode.CreateItem);
             doc.DocUndoManager.CloseEntry();
         } finally {
             if (wasEnabled) {

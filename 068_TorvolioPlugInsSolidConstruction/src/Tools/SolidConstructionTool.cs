@@ -33,7 +33,7 @@ public class SolidConstructionTool : ToolOnePoint, IFileBasedTool {
     /// </param>
     public SolidConstructionTool(Document doc, BFoil foil)
         : base(doc, foil, ResourceHelper.GetString("strSolidConstruction"),
-        null, ExclusiveMode.None) {
+        null, ExclusiveMode.Nestable) {
         // Solids can be placed off the working plane, since their height is applied as a separate
         // offset.
         restrictToWorkingPlane = false;
@@ -113,7 +113,7 @@ public class SolidConstructionTool : ToolOnePoint, IFileBasedTool {
         base.TransferPoint(point);
         // Without a solid cursor there is nothing to place, so the tool resets.
         if (cursor is not SolidCursor sCursor) {
-            return Result.AbortedWithReset;
+            return Result.Abort;
         }
 
         bool wasEnabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Geometric);
@@ -144,6 +144,6 @@ public class SolidConstructionTool : ToolOnePoint, IFileBasedTool {
                 document.EnableAllViewMans(true);
             }
         }
-        return Result.HadSideEffects;
+        return Result.GoOn;
     }
 }

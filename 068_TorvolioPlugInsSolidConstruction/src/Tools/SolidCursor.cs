@@ -28,7 +28,7 @@ public class SolidCursor : CursorStandard, ISnapableCursor {
     /// the element from.
     /// </param>
     public SolidCursor(Tool tool, IList propsList)
-        : base(tool, CursorType.Cross) {
+        : base(tool, CursorType.CrossWire) {
         // The first entry decides whether the cursor is a construction or a subtraction, so an
         // empty list is rejected.
         if (propsList == null || propsList.Count == 0) {
@@ -52,7 +52,7 @@ public class SolidCursor : CursorStandard, ISnapableCursor {
             throw new BaseInvalidOperationException("Wrong properties provided!");
         }
         solidElement.ConstructSolidGeometry();
-        solidElement.AddToggleOffsets(tool.ToggleOffsets);
+        solidElement.AddToggleOffsets(tool.ToggleOffsets, Modifications.None);
     }
 
     /// <summary>

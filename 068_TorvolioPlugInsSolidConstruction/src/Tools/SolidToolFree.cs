@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                        BFoil foil,
                        bool closedPoly,
                        bool showParamDialog)
-   : base(doc,foil,(PrimitiveType)Convert.ToUInt32(PrimitiveType.FreeForm),null,ExclusiveMode.SingleExclusive,(closedPoly)? PolyType.ClosedPoly : PolyType.OpenPoly)
+   : base(doc,foil,ResourceHelper.GetString("strSolidFree"),null,ExclusiveMode.Exclusive,(closedPoly)? PolyType.Closed : PolyType.Open)
   {
    _showParamDialog =showParamDialog;
    this.adjustAtObjectFlags = SnapOnObjectFlags.Face;
@@ -42,10 +42,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
    base.FreezeDirection = showParamDialog;
 
 
-   this.m_freeLinProps = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolidConstructionPath),FoilType.PhysicalFoil);
+   this.m_freeLinProps = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolidConstructionPath),0);
    if (this.m_freeLinProps.Count == 0)
    {
-    this.m_freeLinProps.Add(new PathConstructionProperties(typeof(BaseSolidConstructionPath),FoilType.PhysicalFoil));
+    this.m_freeLinProps.Add(new PathConstructionProperties(typeof(BaseSolidConstructionPath),0));
    }
    this.planes = new List<Plane>();
    this.cursor  =new SweepFreeCursor(this,m_freeLinProps);
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     {
       this.Poly.Points.Add(this.RestrictedLine.p2);
       this.currentPoint.CopyValuesFrom(this.RestrictedLine.p2);
-      UpdateAllViews(ViewUpdateReason.TemporaryDataChanged);
+      UpdateAllViews(ViewUpdateReason.ReplaceCursor);
     }
   }
 
@@ -209,7 +209,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
   /// </summary>
   public override Result Finish(bool aborted)
   {
-   this.UpdateAllViews(ViewUpdateReason.NeedRepaint);
+   this.UpdateAllViews(ViewUpdateReason.InvalidateView);
    Result toolResult = base.Finish(aborted);
    if (!aborted)
    {
@@ -220,7 +220,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     verticalAn = 0;
     RestrictedLine = null;
     this.ToolConstraintStack.Clear();
-    return Result.Good;
+    return Result.Done;
    }
    cursor.ClearCursor3D();
    return toolResult;
@@ -275,10 +275,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     }
 
     // A finished valid polygon ends the input and builds the solid straight away.
-    if (transferPointResult == Result.Good && Poly.IsValid)
+    if (transferPointResult == Result.Done && Poly.IsValid)
     {
       CreateSolids();
-      return Result.Good;
+      return Result.Done;
     }
 
     if (this.Poly.PointCount > 1)
@@ -316,7 +316,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             if (showText.Finish)
             {
               CreateSolids();
-              return Result.Good;
+              return Result.Done;
             }
           }
         }
@@ -325,7 +325,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     }
     // Each accepted point adds its reference plane.
     this.planes.Add(this.referencePlane);
-    return Result.NOP;
+    return Result.GoOn;
   }
 
 
@@ -377,7 +377,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
   public override void UpdateAllViews(ViewUpdateReason reason)
   {
 
-   if(reason == ViewUpdateReason.TemporaryDataChanged)
+   if(reason == ViewUpdateReason.ReplaceCursor)
    {
     SweepFreeCursor cu = this.cursor as SweepFreeCursor;
     if(cu != null)
@@ -436,15 +436,15 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
   {
     Result result = base.OnKeyDown(sender, e, viewMap);
 
-    if (result == Result.Good)
+    if (result == Result.Done)
     {
       // Splits the last leg before the solid is built from the points.
       if (SegmentLength > 0) CreateSegments();
       CreateSolids();
-      return Result.Good;
+      return Result.Done;
     }
 
-    if (result == Result.Reset)
+    if (result == Result.Abort)
     {
       this.ToolConstraintStack.Clear();
     }
@@ -456,7 +456,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       RestrictedLine = null;
       this.ToolConstraintStack.Clear();
     }
-    UpdateAllViews(ViewUpdateReason.NeedRepaint);
+    UpdateAllViews(ViewUpdateReason.InvalidateView);
     return result;
   }
 
@@ -506,7 +506,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
      CyVisu.Public.SceneManager.DisposeSceneNode(cu.VisuObject);
    }
 
-   this.UpdateAllViews(ViewUpdateReason.ToolChanged);
+   this.UpdateAllViews(ViewUpdateReason.InvalidateView);
   }
 
 
@@ -550,7 +550,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
           sr.NodeHit = null;
           sr.PointHit = new Vector3();
           sr.PlaneHit = null;
-          sr.SnappedOn = SnapFlags.None;
+          sr.SnappedOn = SnapFlags.SnapOnNothing;
 
       foreach (var view in document.Views)
       {

@@ -32,10 +32,10 @@ public class SolidToolOnePoint : ToolOnePoint {
     /// </param>
     public SolidToolOnePoint(Document doc, BFoil foil, PrimitiveType primitiveType,
         bool createSubtraction)
-        : base(doc, foil, SolidConstruction.cg(primitiveType), null, ExclusiveMode.None) {
+        : base(doc, foil, SolidConstruction.GetString(primitiveType), null, ExclusiveMode.Nestable) {
         restrictToWorkingPlane = false;
         // Snapping is limited to end points of existing objects.
-        adjustAtObjectFlags = SnapOnObjectFlags.EndPoint;
+        adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
 
         this.createSubtraction = createSubtraction;
         BasePropertiesCollList basePropsList;
@@ -85,7 +85,7 @@ public class SolidToolOnePoint : ToolOnePoint {
     protected override Tool.Result TransferPoint(Vector3 point) {
         _ = base.TransferPoint(point);
         if (cursor is not SolidCursor sCursor) {
-            return Result.AbortedWithReset;
+            return Result.Abort;
         }
 
         IBounds solidBBox = sCursor.SolidElement.Solids.GetBounds();
@@ -118,7 +118,7 @@ public class SolidToolOnePoint : ToolOnePoint {
 
         document.Insert(clonedObject, foil, undoText);
 
-        return Result.HadSideEffects;
+        return Result.GoOn;
     }
 
     /// <summary>

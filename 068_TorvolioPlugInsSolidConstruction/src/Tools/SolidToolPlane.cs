@@ -16,7 +16,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolPlane (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, bool verticalToViewPlane)
       : base (doc, foil, SolidConstruction.GetString (Torvolio.CySolid.Csg.PrimitiveType.Plane), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Half)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Open)
     {
       this.restrictToWorkingPlane = false;
       this.verticalToViewPlane = verticalToViewPlane;
@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (false == aborted)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
       return result;
@@ -78,10 +78,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (3 == this.Poly.PointCount)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
-      return Torvolio.CyCore.Tools.Tool.Result.ProcessMouse;
+      return Torvolio.CyCore.Tools.Tool.Result.GoOn;
     }
 
     public override void OnDataReceived (Torvolio.CyCore.Tools.Tool.Result result)
@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     {
       // A received plane finishes the tool without asking for an object.
       if (null != this.cuttingPlane)
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
 
       return base.TransferObject ();
     }
@@ -111,10 +111,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       object sender, System.Windows.Forms.KeyEventArgs e, Torvolio.CyCore.IViewMapGeo viewMap)
     {
       Torvolio.CyCore.Tools.Tool.Result toolResult = base.OnKeyDown (sender, e, viewMap);
-      if (Torvolio.CyCore.Tools.Tool.Result.Finished == toolResult)
+      if (Torvolio.CyCore.Tools.Tool.Result.Done == toolResult)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
       return toolResult;

@@ -32,17 +32,17 @@ public class SolidToolPolygon : ToolPolygon {
     /// see <see cref="ToolOnePoint.foil"/>
     /// </param>
     public SolidToolPolygon(Document doc, BFoil foil)
-        : base(doc, foil, SolidConstruction.cg(PrimitiveType.Polygon), null,
-              ExclusiveMode.None, PolyType.Concave) {
+        : base(doc, foil, SolidConstruction.GetString(PrimitiveType.Extrusion), null,
+              ExclusiveMode.Nestable, PolyType.Concave) {
         // Polygons may lie in any plane, given by a reference plane or taken from the polygon
         // itself.
         restrictToWorkingPlane = false;
 
         propsList = CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolidConstruction),
-            (int)PrimitiveType.Polygon);
+            (int)PrimitiveType.Extrusion);
         if (propsList.Count == 0) {
             // create a new list with a default constructed properties.
-            propsList.Add(new SolidConstructionProperties(PrimitiveType.Polygon));
+            propsList.Add(new SolidConstructionProperties(PrimitiveType.Extrusion));
         }
         CreateDefaultCursor(true);
     }
@@ -66,7 +66,7 @@ public class SolidToolPolygon : ToolPolygon {
         // own result.
         if (!aborted) {
             CreateElement();
-            return Result.ObjectTransferred;
+            return Result.Done;
         }
         return res;
     }
@@ -82,14 +82,14 @@ public class SolidToolPolygon : ToolPolygon {
     /// See <see cref="Tool.TransferPoint"/> for details.
     /// </returns>
     protected override Tool.Result TransferPoint(Vector3 point) {
-        if (base.TransferPoint(point) == Result.ObjectTransferred) {
+        if (base.TransferPoint(point) == Result.Done) {
             // A closed but invalid polygon is neither built nor ended.
             if (Poly.IsValid) {
                 CreateElement();
-                return Result.ObjectTransferred;
+                return Result.Done;
             }
         }
-        return Result.HadSideEffects;
+        return Result.GoOn;
     }
 
     /// <summary>
@@ -122,7 +122,7 @@ public class SolidToolPolygon : ToolPolygon {
     public override Result TransferObject() {
         // A polygon received as data counts as already transferred, so it is not picked again.
         if (inputPoly != null) {
-            return Result.ObjectTransferred;
+            return Result.Done;
         } else {
             return base.TransferObject();
         }
@@ -133,9 +133,9 @@ public class SolidToolPolygon : ToolPolygon {
     /// </summary>
     public override Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap) {
         Result res = base.OnKeyDown(sender, e, viewMap);
-        if (res == Result.ObjectTransferred) {
+        if (res == Result.Done) {
             CreateElement();
-            return Result.ObjectTransferred;
+            return Result.Done;
         } else {
             return res;
         }
@@ -175,7 +175,7 @@ public class SolidToolPolygon : ToolPolygon {
         Matrix4 inverse = referencePlane.CreateInverseMatrix();
         // Poly itself is changed in place into local plane coordinates.
         Poly.Transform(inverse);
-        Poly2 poly = new Poly2(Poly, AxisType.Z);
+        Poly2 poly = new Poly2(Poly, Util.AxisType.Z);
 
         poly.RemoveUnnecessaryPoints();
         Vector2 center = poly.GetCenter();

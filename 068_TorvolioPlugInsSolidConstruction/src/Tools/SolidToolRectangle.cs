@@ -36,7 +36,7 @@ public class SolidToolRectangle : ToolRectangle {
     /// The primitive type to construct this solid element of
     /// </param>
     public SolidToolRectangle(Document doc, BFoil foil, PrimitiveType primitiveType, bool createSubtraction)
-        : base(doc, foil, SolidConstruction.cg(primitiveType), null, ExclusiveMode.None, 2,
+        : base(doc, foil, SolidConstruction.GetString(primitiveType), null, ExclusiveMode.Nestable, 2,
         RectType.Unconstrained) {
         // The rectangle may lie in any plane, given by a typed-in normal.
         restrictToWorkingPlane = false;
@@ -91,7 +91,7 @@ public class SolidToolRectangle : ToolRectangle {
     /// See <see cref="Tool.TransferPoint"/> for details.
     /// </returns>
     protected override Tool.Result TransferPoint(Vector3 point) {
-        if (base.TransferPoint(point) == Result.ObjectTransferred) {
+        if (base.TransferPoint(point) == Result.Done) {
             // A rectangle needs two corner points, and the solid is centred on the midpoint
             // between them.
             if (Points.Count >= 2) {
@@ -127,8 +127,8 @@ public class SolidToolRectangle : ToolRectangle {
                 }
 
                 // normalize the rectangle's plane normal to x,y,z system
-                Matrix4 rotateX = Matrix4.RotationX(SolidConstruction.ch(rectanglePlane.Normal));
-                Matrix4 rotateZ = Matrix4.RotationZ(SolidConstruction.ci(rectanglePlane.Normal));
+                Matrix4 rotateX = Matrix4.RotationX(SolidConstruction.RotationAngleX(rectanglePlane.Normal));
+                Matrix4 rotateZ = Matrix4.RotationZ(SolidConstruction.RotationAngleZ(rectanglePlane.Normal));
                 // Apply the X rotation first, then the Z rotation, then move to the placement
                 // point; changing this order changes the resulting orientation.
                 rotateX.PostConcat(rotateZ);
@@ -146,11 +146,11 @@ public class SolidToolRectangle : ToolRectangle {
 
                 document.Insert(element, foil, undoText);
 
-                return Result.ObjectTransferred;
+                return Result.Done;
             }
         }
 
-        return Result.HadSideEffects;
+        return Result.GoOn;
     }
 
     /// <summary>

@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolRotation (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil)
       : base (doc, foil, SolidConstruction.GetString (PrimitiveType.Rotation), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, false)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable, false)
     {
       this.restrictToWorkingPlane = false;
 
@@ -40,11 +40,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       CursorStandard cs = base.cursor as CursorStandard;
       if (null == cs)
       {
-        base.cursor = new CursorStandard (this, CursorStandard.CursorType.LineCenter);
+        base.cursor = new CursorStandard (this, CursorStandard.CursorType.RubberLine);
       }
       else
       {
-        cs.TypeOfCursor = CursorStandard.CursorType.LineCenter;
+        cs.TypeOfCursor = CursorStandard.CursorType.RubberLine;
       }
     }
 
@@ -60,13 +60,13 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     protected override Tool.Result TransferPoint (Vector3 point)
     {
-      if (Tool.Result.Finished == base.TransferPoint (point))
+      if (Tool.Result.Done == base.TransferPoint (point))
       {
         this.Create ();
-        return Tool.Result.Finished;
+        return Tool.Result.Done;
       }
 
-      return Tool.Result.ProcessMouse;
+      return Tool.Result.GoOn;
     }
 
     public override void OnDataReceived (Tool.Result result)
@@ -132,11 +132,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       Line3 lineMarker = new Line3 (this.startPoint, this.currentPoint);
       lineMarker.Transform (matInverseOriginalProfile);
 
-      polyTransformed.Translate (-lineMarker.p1.x, -lineMarker.p1.y);
+      polyTransformed.Translate (-lineMarker.p1.x, -lineMarker.p1.y, 0);
       polyTransformed.Rotate (Vector3.zeroVector, Vector3.unitZ, lineMarker.Angle);
 
       Poly2 polyTransformedProj =
-        new Poly2 (polyTransformed, Util.AxisType.ZX);
+        new Poly2 (polyTransformed, Util.AxisType.XZ);
 
       polyTransformedProj.RemoveUnnecessaryPoints ();
 

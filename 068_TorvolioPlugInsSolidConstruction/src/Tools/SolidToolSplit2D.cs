@@ -11,7 +11,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolSplit2D (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, Torvolio.CaltaRa.Elements.BaseSolidConstruction subject)
       : base (doc, foil, ResourceHelper.GetString ("strEditObjectsSplit"), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Half)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Open)
     {
       this.restrictToWorkingPlane = false;
       this.restrictToStartViewMap = true;
@@ -48,10 +48,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       {
         SolidToolSplit3D.PlaneSplitOperation (
           this.subject, this.Poly.GetPolygonPlane (), this.undoText);
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
-      return Torvolio.CyCore.Tools.Tool.Result.ProcessMouse;
+      return Torvolio.CyCore.Tools.Tool.Result.GoOn;
     }
 
     public override void OnDataReceived (Torvolio.CyCore.Tools.Tool.Result result)

@@ -11,7 +11,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     public SolidToolSplit3D (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, Torvolio.CaltaRa.Elements.BaseSolidConstruction subject)
       : base (doc, foil, ResourceHelper.GetString ("strEditObjectsSplit"))
     {
-      this.exclusivityMode = Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity;
+      this.exclusivityMode = Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable;
       this.restrictToWorkingPlane = false;
       this.restrictToStartViewMap = true;
       this.subject = subject;
@@ -27,15 +27,15 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     {
       // The split only runs once the base accepted the point and both a plane and a subject exist;
       // otherwise the tool keeps taking mouse input.
-      if (Torvolio.CyCore.Tools.Tool.Result.Ok == base.TransferPoint (point) &&
+      if (Torvolio.CyCore.Tools.Tool.Result.Object == base.TransferPoint (point) &&
           null != this.ChosenPlane && null != this.subject)
       {
         SolidToolSplit3D.PlaneSplitOperation (
           this.subject, this.ChosenPlane, this.undoText);
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
-      return Torvolio.CyCore.Tools.Tool.Result.ProcessMouse;
+      return Torvolio.CyCore.Tools.Tool.Result.GoOn;
     }
 
     public override void OnDataReceived (Torvolio.CyCore.Tools.Tool.Result result)
@@ -68,8 +68,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
       // Ansichtenaktualisierung verhindern.
       bool bMustEnable = doc.DisableAllViewMans (
-        Torvolio.CyCore.ViewManEnableToggleFlags.ViewManEnableClientNotification |
-        Torvolio.CyCore.ViewManEnableToggleFlags.ViewManEnableSceneNotification);
+        Torvolio.CyCore.ViewManEnableToggleFlags.Update |
+        Torvolio.CyCore.ViewManEnableToggleFlags.Visualization);
 
       try
       {
@@ -85,18 +85,18 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
           string.Format ("{0} ({1} 1//2)", zzBezeichnungUndo, zzToolStep);
         // Removal and insertion are two separate undo entries, labelled step 1/2 and step 2/2 with
         // the tool's undo text.
-        doc.DocUndoManager.OpenEntry (Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Remove, zzArbeitsschrittUndo);
+        doc.DocUndoManager.OpenEntry (Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, zzArbeitsschrittUndo);
 
-        doc.Remove (grundKoerper, Torvolio.CyCore.Document.UndoMode.UseParentUndoEntry);
+        doc.Remove (grundKoerper, Torvolio.CyCore.Document.UndoMode.CreateItem);
 
         doc.DocUndoManager.CloseEntry ();
 
         doc.DocUndoManager.OpenEntry (
-          Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert,
+          Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted,
           string.Format ("{0} ({1} 2//2)", zzBezeichnungUndo, zzToolStep));
 
         // The new body goes on the original body's foil.
-        doc.Insert (sckKoerper, foil, Torvolio.CyCore.Document.UndoMode.UseParentUndoEntry);
+        doc.Insert (sckKoerper, foil, Torvolio.CyCore.Document.UndoMode.CreateItem);
         doc.DocUndoManager.CloseEntry ();
       }
       finally

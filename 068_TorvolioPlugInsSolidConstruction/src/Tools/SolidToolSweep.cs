@@ -27,10 +27,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolSweep (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, bool closedPoly)
       : base (doc, foil, SolidConstruction.GetString (PrimitiveType.Sweep), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity,
-              closedPoly ? PolyType.Half : PolyType.Whole)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable,
+              closedPoly ? PolyType.Closed : PolyType.Open)
     {
-      this.adjustAtObjectFlags = Torvolio.CyCore.Tools.Tool.SnapOnObjectFlags.SpecialSnapOnGeometry;
+      this.adjustAtObjectFlags = Torvolio.CyCore.Tools.Tool.SnapOnObjectFlags.All;
       this.restrictToWorkingPlane = false;
 
       // Größentauchkörper entreißen oder ggf. erzeugen.
@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (false == aborted)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
       return result;
@@ -116,19 +116,19 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         this.planes.Add (this.referencePlane);
 
       // An invalid polygon never creates a solid, even when the base reports Finished.
-      if (Torvolio.CyCore.Tools.Tool.Result.Finished == result && this.Poly.IsValid)
+      if (Torvolio.CyCore.Tools.Tool.Result.Done == result && this.Poly.IsValid)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
-      return Torvolio.CyCore.Tools.Tool.Result.ProcessMouse;
+      return Torvolio.CyCore.Tools.Tool.Result.GoOn;
     }
 
     public override Torvolio.CyCore.Tools.Tool.Result TransferObject ()
     {
       if (null != this.pathMarkerResult)
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
 
       return base.TransferObject ();
     }
@@ -136,7 +136,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     public override void UpdateAllViews (Torvolio.CyCore.ViewUpdateReason reason)
     {
       // The preview is only recomputed on pointer moves, not for every view update.
-      if (Torvolio.CyCore.ViewUpdateReason.PointerMove == reason)
+      if (Torvolio.CyCore.ViewUpdateReason.ReplaceCursor == reason)
       {
         SweepCursor sweepCursor = this.cursor as SweepCursor;
         if (null != sweepCursor)
@@ -150,10 +150,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       object sender, System.Windows.Forms.KeyEventArgs e, Torvolio.CyCore.IViewMapGeo viewMap)
     {
       Torvolio.CyCore.Tools.Tool.Result toolResult = base.OnKeyDown (sender, e, viewMap);
-      if (Torvolio.CyCore.Tools.Tool.Result.Finished == toolResult)
+      if (Torvolio.CyCore.Tools.Tool.Result.Done == toolResult)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Finished;
+        return Torvolio.CyCore.Tools.Tool.Result.Done;
       }
 
       return toolResult;

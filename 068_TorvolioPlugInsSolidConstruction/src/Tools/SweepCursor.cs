@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
           this.sweepNode.Planes.AddRange (sckSweepTool.Planes);
         }
 
-        sckVisualizationSolid = this.sweepNode.ComputeSolid ();
+        sckVisualizationSolid = this.sweepNode.ComputeSolid (null);
       }
 
       if (null != sckVisualizationSolid)
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
       // Bitmuster für Visualisierung prüfen!
       if (false == Torvolio.PrilaZo.FlagSet.AnyFlagsSet (
-            this.drawFlags, Torvolio.CyCore.Cursors.CursorDrawingFlags.LabelCenter))
+            this.drawFlags, Torvolio.CyCore.Cursors.CursorDrawingFlags.DrawCursor3D))
       {
         return;
       }

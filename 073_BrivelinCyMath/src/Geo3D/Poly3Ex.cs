@@ -66,6 +66,16 @@ namespace Torvolio.CyMath.Geo3D
         this.AddContour(new Poly3(p, 0.0));
     }
 
+    /// <summary>
+    /// The 2D polygon's contours in the plane z = the given height.
+    /// </summary>
+    public Poly3Ex(Torvolio.CyMath.Geo2D.Poly2Ex poly, double z)
+      : this(poly.ContourCount)
+    {
+      foreach (Torvolio.CyMath.Geo2D.Poly2 p in poly.Contours)
+        this.AddContour(new Poly3(p, z));
+    }
+
     public Poly3Ex(Poly3Ex poly)
     {
       if (poly == null)

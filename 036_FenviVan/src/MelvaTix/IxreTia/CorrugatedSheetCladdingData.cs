@@ -6,6 +6,7 @@ using System.Runtime.Serialization ;
 using Torvolio.CyMath ;
 using Torvolio.CyMath.Collections ;
 using Torvolio.CyGUI.Drawing ;
+using Torvolio.CyMath.Geo2D ;
 using Torvolio.CyGUI.Base ;
 using Torvolio.PrilaZo.Configuration ;
 namespace FenviVan.MelvaTix.IxreTia
@@ -253,6 +254,35 @@ namespace FenviVan.MelvaTix.IxreTia
 			{
 				return CntSegments * LedgeWidth ;
 			}
+		}
+
+		/// <summary>
+		/// The sheet's cross-section: CntSegments waves of LedgeWidth each, LedgeHeight from trough
+		/// to crest (a cosine wave, 12 points a wave), 2 mm thick, centred on the origin like the
+		/// other profiles.
+		/// </summary>
+		public Poly2 CreateCrossSectionPoly()
+		{
+			const double thickness = 0.002 ;
+			const int pointsPerWave = 12 ;
+			int waves = Math.Max( 1, CntSegments ) ;
+			double width = Math.Max( 0.001, LedgeWidth ) ;
+			double height = Math.Max( 0.0, LedgeHeight ) ;
+			int count = waves * pointsPerWave ;
+			Poly2 poly = new Poly2() ;
+			for ( int i = 0 ; i <= count ; i++ )
+			{
+				double x = i * width / pointsPerWave ;
+				poly.Points.Add( new Vector2( x, 0.5 * height * ( 1.0 - Math.Cos( 2.0 * Math.PI * x / width ) ) + thickness ) ) ;
+			}
+			for ( int i = count ; i >= 0 ; i-- )
+			{
+				double x = i * width / pointsPerWave ;
+				poly.Points.Add( new Vector2( x, 0.5 * height * ( 1.0 - Math.Cos( 2.0 * Math.PI * x / width ) ) ) ) ;
+			}
+			poly.Translate( 0.5 * -( waves * width ), 0.5 * -( height + thickness ) ) ;
+			poly.Closed = true ;
+			return poly ;
 		}
 	} 
 }

@@ -412,7 +412,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 // The end point is the bough origin moved along local x by the beam length.
                 RayXYZ res = new RayXYZ( true, mat.Origin, mat.MultPointX( tiePiece.NcBeamProperties.Length), tiePiece);
 
-                BaseRoofCrease crease = tiePiece.Parent.FindParent( typeof(BaseRoofCrease)) as BaseRoofCrease;
+                BaseRoofCrease crease = ((AECElement)tiePiece.Parent).FindParent( typeof(BaseRoofCrease)) as BaseRoofCrease;
                 // idx is passed by ref and only changes when the attribute exists. If it is
                 // missing, the caller's last value stays. A negative index leaves z unchanged.
                 if ( tiePiece.Bough.Attributes.GetValue( "TempIndex", ref idx))
@@ -685,7 +685,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     {
                         // The called method takes reused trimmers out of tiePieceTrimmer through
                         // the ref parameter. Whatever is left gets deleted below.
-                        TiePiecesInsertTrimmerJoists( crease, thisTrimmerAxArray, ref tiePieceTrimmer);
+                        CreateTrimmerBeam( crease, thisTrimmerAxArray, ref tiePieceTrimmer);
                     }
 
                     // Tie-piece trimmers on creases that get no new axes are all removed.

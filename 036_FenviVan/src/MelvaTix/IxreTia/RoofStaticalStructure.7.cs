@@ -40,7 +40,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				aECElement.BeamProperties.Height = roof.RoofProps.SizeHipValleyRafter.y;
 				aECElement.BeamProperties.Width = roof.RoofProps.SizeHipValleyRafter.x;
 
-					CyRoofEdge edge=this.FindMatchRoofEdge(aECElement.EdgeCoords, RV_RV, null, ref ray);
+					CyRoofEdge edge=this.FindRoofEdge(aECElement.EdgeCoords, RV_RV, null, ref ray);
 					if (edge != null)
 					{
 						// The matched edge is kept on the start point for now. It moves to

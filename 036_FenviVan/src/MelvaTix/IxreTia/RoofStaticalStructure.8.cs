@@ -322,7 +322,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             }
                             if (refReps.Count > 0)
                             {
-                                this.ConnectReplacementsToEdge(crease, refRoofEdge, refReps, 0d, false);
+                                this.CutBeamsAtRoofEdge(crease, refRoofEdge, refReps, 0d, false);
                             }
                         }
                         catch (Exception ex)

@@ -96,7 +96,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				// The generated beams are cut against the crease. Shade axes collect the pieces
 				// that need separate shade beams. The cut axes, not the original beams, become the
 				// rafters.
-				RayXYZArray cutAxis = cutBeamAxes (crease, beamlist, null, null, shadeAxis);
+				RayXYZArray cutAxis = CreateTerminatedAxes (crease, beamlist, null, null, shadeAxis);
 				// The list is emptied so it now holds the cut rafters instead of the uncut
 				// generated beams.
 				beamlist.Clear ();

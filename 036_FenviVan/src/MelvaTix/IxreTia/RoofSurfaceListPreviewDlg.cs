@@ -25,7 +25,7 @@ namespace FenviVan.MelvaTix.IxreTia
 	public class RoofSurfaceListPreviewDlg : System.Windows.Forms.Form
 	{
 		/// <summary>
-		/// Each entry must be a RoofSurfaceListData.RoofSurfaceValues. Its claddings[0] holds the
+		/// Each entry must be a StoryWithRoofSurfaces. Its claddings[0] holds the
 		/// roof surfaces, and livingAreas and outerAreas are indexed in step with those surfaces.
 		/// </summary>
 		ArrayList m_roofSurValColl;
@@ -193,7 +193,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 				int i = 1;
 
-				foreach (RoofSurfaceListData.RoofSurfaceValues roofSurVal in m_roofSurValColl)
+				foreach (StoryWithRoofSurfaces roofSurVal in m_roofSurValColl)
 				{
 					Infragistics.Win.UltraWinListView.UltraListViewGroup g = new Infragistics.Win.UltraWinListView.UltraListViewGroup();
 					// The key gets its dormer suffix before the group is added to ultraListView.

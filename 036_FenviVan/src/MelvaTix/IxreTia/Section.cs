@@ -855,7 +855,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				// null.
 				if(this.edge_projection == null)
 				{
-					this.edge_projection = new ProjectionEdge(null);
+					this.edge_projection = new ProjectionEdge((Crease)null);
 				}
 				return this.edge_projection;
 			}

@@ -676,7 +676,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				polyDrill.AddRange(SectionPair.PairMath.CreateDrillCircle(c_dDrillDiameter));
 				// Translate acts on the whole list, so entries already in polyDrill are moved as
 				// well.
-				polyDrill.Translate(v5);
+				polyDrill.Translate(v5.x, v5.y);
 
 				SectionPair.PairMath.MirroringHor(mirroring, mirrorPos, polyDrill);
 

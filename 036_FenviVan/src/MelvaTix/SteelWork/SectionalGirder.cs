@@ -579,7 +579,7 @@ namespace FenviVan.MelvaTix.SteelWork
 
       Line2 lineA = new Line2(p1, p2);
       Line2 lineB = new Line2(p3, p4);
-      if (lineA.IntersectLine(lineB, ss) != LineUtil.Relation2D.None)
+      if (lineA.IntersectLine(lineB, ss) != Line2.IntersectLineResult.eReturnNone)
       {
         return true;
       }

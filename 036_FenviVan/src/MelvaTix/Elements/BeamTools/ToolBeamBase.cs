@@ -69,7 +69,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
             : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Polyline)
         {
-            this.mProperties = (AECProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseNcBeam), 0U, typeof(BaseNcBeamProperties));
+            this.mProperties = (AECProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseNcBeam), 0, typeof(BaseNcBeamProperties));
             this.mBeamProperties = this.mProperties as BaseNcBeamProperties;
             // Without stored beam properties, a free timber default is used.
             if (this.mBeamProperties == null)

@@ -48,7 +48,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 		public string statusText = "";
 		public string statusTodo = "";
 
-		public ToolSelectPlanes(Torvolio.CyCore.Document doc, BFoil foil, string undoText, Cursor cursor)
+		public ToolSelectPlanes(Torvolio.CyCore.Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor)
 			: base(doc, foil, undoText, cursor, (TypeList)null)
 		{
 			flags = Tool.ToolFlags.DoneByEnter;

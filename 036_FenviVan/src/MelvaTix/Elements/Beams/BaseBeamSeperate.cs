@@ -34,7 +34,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         /// constructor waits until the dialog applies data.
         /// </summary>
         public BaseBeamSeperate(BeamSeperateProperties props)
-            : base(null)
+            : base((Document)null)
         {
             objectProps.Add(props);
             this.ConstructSolidGeometry();

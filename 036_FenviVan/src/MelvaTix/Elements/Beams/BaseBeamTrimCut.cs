@@ -22,7 +22,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     /// <summary>
     /// Without a document, the geometry is built right away so the element can be shown on its own.
     /// </summary>
-    public BaseBeamTrimCut(BeamTrimCutProperties props): base(null)
+    public BaseBeamTrimCut(BeamTrimCutProperties props): base((Document)null)
     {
       this.objectProps.Add(props);
       ConstructSolidGeometry();

@@ -629,7 +629,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     // Material slot 7 of the roof properties is the default material for a new
                     // valley board.
-                    beamValleyBoard.CopyMaterialFrom(((AECProperties)baseRoofShape.RoofProps).Materials[7]);
+                    beamValleyBoard.CopyMaterialFrom((Torvolio.CaltaRa.Materials.AECMaterial)((AECProperties)baseRoofShape.RoofProps).Materials[7]);
                 }
                 if (beamValleyBoard != null && DialogResult.OK == beamValleyBoard.ShowDialog(Torvolio.CyCore.Application.MDIParent as System.Windows.Forms.IWin32Window))
                 {

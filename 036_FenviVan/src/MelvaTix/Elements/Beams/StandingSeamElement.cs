@@ -26,7 +26,6 @@ using Torvolio.CyGUI.Dialogs;
 using Torvolio.PrilaZo.Configuration;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
-using Point = Torvolio.CyMath.Geo2D.Point;
 
 
 
@@ -61,7 +60,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         #endregion
 
         #region Public functions
-        internal override void CalcTopFaces()
+        internal override void CollectTopFaces()
         {
             try
             {

@@ -2,8 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using System.Text;
 using AEC = Torvolio.CaltaRa;
-using Cur = Torvolio.PrilaZo.Resource;
-using Drw = Torvolio.CyVisu.Drawing;
 using CyCore = Torvolio.CyCore;
 using CyVisu = Torvolio.CyVisu;
 using CyGUI = Torvolio.CyGUI;

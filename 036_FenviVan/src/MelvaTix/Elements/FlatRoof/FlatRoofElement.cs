@@ -93,8 +93,8 @@
             {
                 // Elements stored with no flags get flag 1 set on load, so older files do not come
                 // back with an empty flag set.
-                if (objectFlags == 0u)
-                    objectFlags |= 1u;
+                if (ObjectFlags == 0u)
+                    ObjectFlags |= BaseObjectFlags.ComplexRepresentation2D;
             }
 
             /// <summary>

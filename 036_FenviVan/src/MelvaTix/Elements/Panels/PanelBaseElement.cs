@@ -566,7 +566,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                             // = 0. The cut face, tagged 9999, gives the pocket outline in the YZ
                             // plane.
                             op_part.Split(new_plane, op_split1, op_split2, 9999);
-                            Poly3ExList pl = op_split2.GetFacesPolysMaterialSpecific(9999);
+                            Poly3ExList pl = op_split2.GetFacesPolysMaterialSpecific(9999, true);
                             if (pl != null && pl.Count > 0) {
                                 Poly2 pkt_poly = new Poly2(pl[0].Contours[0], AxisType.YZ);
 

@@ -148,7 +148,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         }
                         if (viewAECProperties != null)
                         {
-                            new RoofReplacementDraw(this).va(viewMan, viewAECProperties);
+                            new RoofReplacementDraw(this).Insert2DRep(viewMan, viewAECProperties);
                         }
                         else
                         {

@@ -1355,7 +1355,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             var pieces = new Poly3List();
             foreach (var poly in polys)
             {
-                var difference = Poly3W.Difference(poly, clipPoly) ?? new List<Poly3> { poly }; // null: no overlap, the piece stays whole
+                var difference = Poly3W.Difference(poly, clipList);
                 foreach (var part in difference)
                     if (part.Points.Count > 2) pieces.Add(part);
             }

@@ -29,7 +29,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
    public class BaseRoofEdge : AECRoofPartialElement {
       
       public BaseRoofEdge()
-         : base(null) {
+         : base((Document)null) {
       }
 
       public BaseRoofEdge( BaseRoofEdge src)

@@ -1115,7 +1115,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
       }
       foreach(Poly3 contor in subPolygon.Contours)
       {
-       PolyTools.RemoveUnnecessaryPoints(contor);
+       contor.RemoveUnnecessaryPoints();
       }
      }
      for(int i=0;i<shapeCount;i++)
@@ -1310,7 +1310,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
          foreach(Poly3 contor in surftmp.Contours)
          {
-          PolyTools.RemoveUnnecessaryPoints(contor);
+          contor.RemoveUnnecessaryPoints();
          }
          // The face has to be reversed here to match the surface's orientation. Holes are added
          // without clearing the ones already there.

@@ -24,7 +24,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
     [Serializable]
     public class BaseRoofSection : AECRoofPartialElement
     {
-        internal Poly3List sectionOutlines = new Poly3List();
+        internal Poly3List ChimneyHoles = new Poly3List();
+        /// <summary>
+        /// the chimney holes of the section's roof surfaces (see ChimneyHoles)
+        /// </summary>
+        internal Poly3List Chimneys => this.ChimneyHoles;
 
         public BaseRoofSection(Document doc, RoofSectionProperties props)
              : base(doc)
@@ -256,7 +260,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         public override int AddChildElement(IAECElement childElement, bool undoRedo)
         {
-            (childElement as IBaseObject).Document = this.Document;
+            ((BaseObject)childElement).Document = this.Document;
 
             int index = base.AddChildElement(childElement, undoRedo);
 

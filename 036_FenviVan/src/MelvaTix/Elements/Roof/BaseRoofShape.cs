@@ -794,7 +794,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// <param name="computeRoofsurfaces"></param>
         /// <param name="foil"></param>
         /// <returns></returns>
-        public bool ReplaceRoofInDocument(bool computeRoofsurfaces, BFoil foil)
+        public bool ReplaceRoofInDocument(bool computeRoofsurfaces, BFoil foil = null)
         {
             DormerToolBase.ClearRoofSurfaceBuffer();
 
@@ -1689,6 +1689,24 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
         }
 
+        /// <summary>
+        /// moves the children of parent (and theirs) from sourceFoil to destinationFoil
+        /// </summary>
+        private static void OnFoilChangedObject(AECElement parent, BFoil sourceFoil, BFoil destinationFoil)
+        {
+            foreach (AECElement ele in parent.Children.OfType<AECElement>())
+            {
+                Application.ActiveDocument.ViewManRemove(ele, false);
+                sourceFoil.RemoveBaseObject(ele);
+                destinationFoil.AddBaseObject(ele);
+                Application.ActiveDocument.ViewManInsert(ele, false);
+                if (ele.Children.Count > 0)
+                {
+                    OnFoilChangedObject(ele, sourceFoil, destinationFoil);
+                }
+            }
+        }
+
 
         #endregion onActions
         #region PreparePage and apply data
@@ -2091,8 +2109,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                     viewAECProps.RoofUseReplacementDraw == true)
                             {
                                 RoofReplacementDraw drawDevice = new RoofReplacementDraw(this);
-                                drawDevice.InsertRoofSectionSeperationLines(viewMan, viewAECProps);
-                                drawDevice.InsertSectionlineFigure(viewMan, viewAECProps);
+                                drawDevice.Insert2DRep(viewMan, viewAECProps);
+                                drawDevice.Insert2DRep_Isobaric(viewMan, viewAECProps);
                             }
                             else
                             {
@@ -3056,7 +3074,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             try
             {
-                Poly2 chimneyPoly = BaseRoofSurface.CreateChimneyWorldCordinates(chimney);
+                Poly2 chimneyPoly = BaseRoofSurface.GetChimneyOutline(chimney);
                 foreach (IBaseObject iSurface in surfaceList)
                 {
                     BaseRoofSurface surface = (BaseRoofSurface)iSurface;
@@ -3064,7 +3082,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     if (!surface.ParentCreaseElement.CreaseProperties.Data.IsVerge &&
                         new Poly2((Poly3)surface.RoofSurface, Util.AxisType.XY).IsAnyPointInside(chimneyPoly))
                     {
-                        CyRoofSurface hole = surface.ChimneyRelatedPolygon(chimneyPoly, chimney);
+                        CyRoofSurface hole = surface.CreateChimneyReplacementHole(chimneyPoly, chimney);
                         if (hole != null)
                         {
                             surface.RoofSurface.AddHole(hole);
@@ -3201,7 +3219,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             foreach (IBaseObject iSurface in surfaceList)
             {
-                ((BaseRoofSurface)iSurface).ResetRoofPaths();
+                ((BaseRoofSurface)iSurface).RemoveReplacementHoles();
             }
         }
 
@@ -3607,7 +3625,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 BaseObjectCollList surfaceList = FindChildren(typeof(BaseRoofSurface), true);
                 foreach (IBaseObject iChimney in roofChimneys)
                 {
-                    Poly2 chimneyPoly = BaseRoofSurface.CreateChimneyWorldCordinates((BaseChimney)iChimney);
+                    Poly2 chimneyPoly = BaseRoofSurface.GetChimneyOutline((BaseChimney)iChimney);
                     foreach (IBaseObject iSurface in surfaceList)
                     {
                         BaseRoofSurface surface = (BaseRoofSurface)iSurface;

@@ -610,7 +610,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				BaseObjectCollList rsList = FindChildren(typeof(BaseRoofSurface), true);
 				foreach (BaseChimney chim in roofChimneys)
 				{
-					Poly2 chimPoly2 = BaseRoofSurface.CalcXYPoly(chim);
+					Poly2 chimPoly2 = BaseRoofSurface.GetChimneyOutline(chim);
 
 					// Chimneys are matched only against non-verge surfaces whose XY outline
 					// contains any point of the chimney outline. A chimney is added once for each

@@ -204,12 +204,12 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					}
 					else if (FindParent(typeof(BaseRoofCrease)) is BaseRoofCrease baseRoofCrease && baseRoofCrease.CreaseProperties.Data.IsVerge && mSolid != null)
 					{
-						Poly3Ex[] array = mSolid.FacesPolys();
+						var array = mSolid.FacesPolys();
 						foreach (Poly3Ex poly3Ex in array)
 						{
 							if (poly3Ex.Contours.Count >= 1)
 							{
-								viewMan.InsertPoly3Ex(this, poly3Ex, new LineProperties(), new HatchFillProperties());
+								viewMan.InsertPoly3Ex(this, poly3Ex, new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Default);
 							}
 						}
 					}
@@ -408,7 +408,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			{
 				Poly2 poly = new Poly2(outer, Util.AxisType.XZ);
 				Poly2 poly2 = new Poly2(hole, Util.AxisType.XZ);
-				Vector2[] points = poly2.Points;
+				var points = poly2.Points;
 				foreach (Vector2 pscr in points)
 				{
 					if (IsPointOnContour(pscr, poly))
@@ -416,7 +416,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 						return false;
 					}
 				}
-				Vector2[] points2 = poly2.Points;
+				var points2 = poly2.Points;
 				foreach (Vector2 pt in points2)
 				{
 					if (poly.IsPointInside(pt))
@@ -743,7 +743,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			foreach (Poly3 hole in RoofSurface.Holes)
 			{
 				CyRoofSurface cyRoofSurface = (CyRoofSurface)hole;
-				if (cyRoofSurface.Tag is BaseChimneyTopElement)
+				if (cyRoofSurface.Tag is FenviVan.MelvaTix.IxreTia.ChimneyReplacementTag)
 				{
 					poly3List.Add(cyRoofSurface);
 				}
@@ -803,13 +803,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				Vector3 origin = matrix.Origin;
 				Vector3 dir = matrix.MultNormalNotNormalize(Vector3.unitZ);
 				Poly3 poly = new Poly3();
-				Vector3[] points = outline.Points;
+				var points = outline.Points;
 				foreach (Vector3 p in points)
 				{
 					poly.Points.Add(Vector3.PiercingVertialWidthPlane(p, origin, dir));
 				}
 				CyRoofSurface cyRoofSurface = new CyRoofSurface();
-				cyRoofSurface.Tag = new BaseChimneyTopElement(chimney, ParentCreaseElement);
+				cyRoofSurface.Tag = new FenviVan.MelvaTix.IxreTia.ChimneyReplacementTag { chimney = chimney, crease = ParentCreaseElement };
 				RoofCrease.ReplacementHoleAddEdges(poly, cyRoofSurface);
 				return cyRoofSurface;
 			}
@@ -832,7 +832,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				Matrix34 matrix = Matrix34.FromTwoPoints(referenceEdge.p1, referenceEdge.p2);
 				Matrix34 matrix2 = Matrix34.FromTwoPointsInvers(referenceEdge.p1, referenceEdge.p2);
 				Poly3 poly = new Poly3();
-				Vector2[] points = outline.Points;
+				var points = outline.Points;
 				foreach (Vector2 vector in points)
 				{
 					poly.Points.Add(matrix2.MultPoint(vector.x, vector.y, 0.0));

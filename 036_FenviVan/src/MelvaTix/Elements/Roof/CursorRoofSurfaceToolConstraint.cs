@@ -63,7 +63,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             var tRayArr = this._baseRoofSurface.RoofSurface.GetEdges(true);
             if (tRayArr != null)
             {
-              foreach (var ray in tRayArr.Rays)
+              foreach (Torvolio.CyNcStruct.Lib3D.RayXYZ ray in tRayArr.Rays)
               {
                 this._line3List.Add(new Line3(ray.Org, ray.End));
               }

@@ -174,7 +174,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     return null;
                 }
                 roof.RebuildSurfaces(true);
-                roof.ConstructSolidGeometryEx(false);
+                roof.ConstructSolidGeometryEx(false, false);
 
                 if (thisDormer != null)
                 {

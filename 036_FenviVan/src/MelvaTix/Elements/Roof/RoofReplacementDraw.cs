@@ -130,7 +130,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 							{
 								BaseRoofSurface baseRoofSur = (BaseRoofSurface)iBR;
 								bool isCalcCutRoof; Poly3ExList SpatzPolys; Poly3ExList SpatzAxPloys;
-								isCalcCutRoof = baseRoofSur.CalcDataOfCuttingRoof(viewProp.RoofsCutHeight, out SpatzPolys, out SpatzAxPloys);
+								isCalcCutRoof = baseRoofSur.SplitAtHeight(viewProp.RoofsCutHeight, out SpatzPolys, out SpatzAxPloys);
 								if (isCalcCutRoof)
 								{
 									roofsPoly3List.AddRange(SpatzPolys);
@@ -181,7 +181,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 							foreach (IBaseObject iBR in bOCollList)
 							{
 								BaseRoofSurface baseRoofSur = (BaseRoofSurface)iBR;
-								Poly3Ex p3Ex = BaseRoofSurface.CalcCorrectPoly3Ex(baseRoofSur.RoofSurface);
+								Poly3Ex p3Ex = BaseRoofSurface.CreatePoly3ExWithDormerHoles(baseRoofSur.RoofSurface);
 								if (p3Ex != null)
 								{
 									// The surface is stored in the tag so RoofLinesInPitch can

@@ -23,6 +23,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		private BaseRoofShape the_roofBuffer;
 		private bool the_intern_roofbuffer;
 		private int isMergeGroupElement;
+		// set while the properties dialog edits the roof (see BaseRoofShape.PreparePageDialog/OnAppliedData)
+		internal bool isInteractiveDialog;
 		private bool isFreeTimberWork;
 		private bool isHallConstruction;
 		private double trussWith = 0.2;

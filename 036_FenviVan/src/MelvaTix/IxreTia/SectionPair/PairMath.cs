@@ -177,6 +177,25 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 
 		/// <summary>
+		/// Drill symbol: a circle of the diameter around the origin (closed, 36 points); the caller
+		/// moves it onto the drill point.
+		/// </summary>
+		public static Poly2List CreateDrillCircle(double diameter)
+		{
+			Poly2 circle = new Poly2();
+			double radius = 0.5 * diameter;
+			for (int i = 0; i < 36; i++)
+			{
+				double angle = i * 2.0 * Math.PI / 36.0;
+				circle.Points.Add(new Vector2(radius * Math.Cos(angle), radius * Math.Sin(angle)));
+			}
+			circle.Closed = true;
+			Poly2List polys = new Poly2List();
+			polys.Add(circle);
+			return polys;
+		}
+
+		/// <summary>
 		/// Erzeugt einen Doppelpfeil
 		/// </summary>
 		/// <param name="center">Center</param>

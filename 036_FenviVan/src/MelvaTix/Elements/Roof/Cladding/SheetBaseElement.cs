@@ -139,18 +139,18 @@ namespace FenviVan.MelvaTix.Elements.Roof.Cladding
 							// window cuts already made.
 							try
 							{
-								if (baseRoofCrease.ParentSectionElement.aba.Count > 0)
+								if (baseRoofCrease.ParentSectionElement.ChimneyHoles.Count > 0)
 								{
-									foreach (global::Torvolio.CyMath.Geo3D.Poly3 current2 in baseRoofCrease.ParentSectionElement.aba)
+									foreach (global::Torvolio.CyMath.Geo3D.Poly3 current2 in baseRoofCrease.ParentSectionElement.ChimneyHoles)
 									{
 										global::Torvolio.CyRoof.CyRoofSurface cyRoofSurface = current2 as global::Torvolio.CyRoof.CyRoofSurface;
 										if (cyRoofSurface == null)
 										{
 											continue;
 										}
-										// Only surfaces tagged with a G carry a chimney to cut
+										// Only surfaces tagged with a ChimneyReplacementTag carry a chimney to cut
 										// out.
-										G tag = ((global::Torvolio.CyRoof.Poly3W)cyRoofSurface).Tag as G;
+										FenviVan.MelvaTix.IxreTia.ChimneyReplacementTag tag = ((global::Torvolio.CyRoof.Poly3W)cyRoofSurface).Tag as FenviVan.MelvaTix.IxreTia.ChimneyReplacementTag;
 										if (tag == null)
 										{
 											continue;

@@ -94,7 +94,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LogJoinery
 					NcNode_0.Parameter.Add(new NcPara("Bs", dSideWidth));		// width left/right
 					NcNode_0.Parameter.Add(new NcPara("Ts", dHouseDepth));	
 					NcNode_0.Parameter.Add(new NcPara("V",  iShoulder));
-					NcNode_0.Typ   = (int)eJoinery.HalfLap;
+					NcNode_0.Typ   = (int)Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.eLOG_HOME;
 					NcNode_0.RefPageTyp = refPage;
 								
 

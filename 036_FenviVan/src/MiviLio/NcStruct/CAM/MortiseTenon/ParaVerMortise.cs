@@ -28,7 +28,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
 					NcNode_0.Parameter.Add(new NcPara("B",	  dWidth));			// tenon width
 					NcNode_0.Parameter.Add(new NcPara("Wi",   dAngle));			// angle
 					NcNode_0.Parameter.Add(new NcPara("Nei",  dBevel));			// bevel
-					NcNode_0.Typ   = (int)eJoinery.Mortise;
+					NcNode_0.Typ   = (int)Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.eMORTISE_VERT;
 					NcNode_0.RefPageTyp = refPage;
 				string	 para1 = "6";
 

@@ -51,7 +51,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.BlockingGroove
                 root.Parameter.Add(new NcPara("T", dDepth, null));
                 root.Parameter.Add(new NcPara("B", dWidth, null));
                 //------------------------------------------------------------
-                root.Typ = (int)Torvolio.CyNcStruct.eCNCTyp.eBlockingGroove;
+                root.Typ = (int)Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.eBLOCKING_GROOVE;
                 root.RefPageTyp = refPage;
                 //------------------------------------------------------------
                 NcNode cutt = new NcNode(root);

@@ -46,7 +46,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Marking
                 root.Parameter.Add(new NcPara("D", dDouMarkDis, null));
                 root.Parameter.Add(new NcPara("Wi", dAngle, null));
                 //------------------------------------------------------------
-                root.Typ = (int)Torvolio.CyNcStruct.eCNCTyp.eMarking;
+                root.Typ = (int)Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.eMARKING;
                 root.RefPageTyp = refPage;
 
                 // The line is WY long; it is stood across the beam, turned by Wi, and shifted by

@@ -48,7 +48,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Planing
                 // The cutting depth is fixed at 0.002 and cannot be set from a field.
                 root.Parameter.Add(new NcPara("T", 0.002, null));
                 //------------------------------------------------------------
-                root.Typ = (int)Torvolio.CyNcStruct.eCNCTyp.ePlaning;
+                root.Typ = (int)Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.ePLANING;
                 root.RefPageTyp = refPage;
 
                 //------------------------------------------------------------

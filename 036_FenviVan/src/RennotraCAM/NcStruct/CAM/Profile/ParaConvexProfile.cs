@@ -39,7 +39,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
                 root.Parameter.Add(new NcPara("Abs", dBackCut, null));
                 root.Parameter.Add(new NcPara("Tie", dDepth, null));
                 //------------------------------------------------------------
-                root.Typ = (int)Torvolio.CyNcStruct.eCNCTyp.eConvexProfil;
+                root.Typ = (int)Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.ePROFILE_CONVEX;
                 root.RefPageTyp = refPage;
 
                 // The cutter sees the root's R only through this formula parameter, so the

@@ -54,7 +54,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Slot
                 // reads it.
                 root.Parameter.Add(new NcPara("Arf", splinterFree, null));
                 //------------------------------------------------------------
-                root.Typ = (int)Torvolio.CyNcStruct.eCNCTyp.eMorticeLimbFreeEnds;
+                root.Typ = (int)Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.eSLOT;
                 root.RefPageTyp = refPage;
                 //------------------------------------------------------------
                 SolidBrick solid = new SolidBrick(root, "BRICK", "&L", "&B", "&DSIZE");
