@@ -63,7 +63,7 @@ namespace ArConImport {
 				xmlDoc.Load(fileName);
 
 				//Document
-				wasViewVisible = doc.DisableAllViewMans(ViewManEnableToggleFlags.ViewMansOnlyFlag);
+				wasViewVisible = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
 				AECManager.DisableClipping();
 
@@ -145,14 +145,14 @@ namespace ArConImport {
 				foreach(BStory story in building.Stories) {
 					//walls
 					BaseObjectCollList walls = environment.GetObjects(
-						ObjectSearchScope.Storey, story,
+						ObjectSearchScope.GivenObject, story,
 						typeof(BaseWall));
 					BaseObjectCollList intWalls = new BaseObjectCollList();
 					foreach(BaseWall curWall in walls) {
 						BaseWall wall = (BaseWall)curWall;
 						WallIntersector.AddOneWall(wall,
-							wall.Foil, IntersectionMode.CompleteWallLength,
-							false, true, intWalls, 0.01);
+							wall.Foil, IntersectionMode.Always,
+							false, true, intWalls, true, 0.01);
 					}
 
 					foreach(BaseWall curWall in walls) {
@@ -214,7 +214,7 @@ namespace ArConImport {
 
 			if(buildingLevel > 0) {
 				//insert building first
-				document.Insert(bldg, environment.Foil, Document.UndoMode.DontRecordUndo,
+				document.Insert(bldg, environment.Foil, Document.UndoMode.None,
 					false, false);
 			}
 
@@ -223,16 +223,16 @@ namespace ArConImport {
 			// itself.
 			for(int i = (buildingLevel == 0 ? 1 : 0); i < bldg.Stories.Count; i++) {
 				BStory story = bldg.Stories[i];
-				document.Insert(story.CurrentFoil, null, Document.UndoMode.DontRecordUndo,
+				document.Insert(story.CurrentFoil, null, Document.UndoMode.None,
 					false, false);
 
 				// Only the last storey is inserted with the final flag set to true, so that work
 				// the flag triggers runs once per building rather than once per storey.
 				if(i == (bldg.Stories.Count - 1)) {
-					document.Insert(story, bldg.Foil, Document.UndoMode.DontRecordUndo,
+					document.Insert(story, bldg.Foil, Document.UndoMode.None,
 						false, true);
 				} else {
-					document.Insert(story, bldg.Foil, Document.UndoMode.DontRecordUndo,
+					document.Insert(story, bldg.Foil, Document.UndoMode.None,
 						false, false);
 				}
 			}
@@ -320,7 +320,7 @@ namespace ArConImport {
 				WorkingPlane workingPlane = new WorkingPlane("");
 				workingPlane.PlanePoint.z = level_;
 				BFoilAEC foil = new BFoilAEC(document, story,
-					Brivelin.CyAEC.ResourceHelper.GetString("strFoilPlanView"),
+					Torvolio.CaltaRa.ResourceHelper.GetString("strFoilPlanView"),
 					workingPlane);
 				story.AddFoil(foil);
 			}
@@ -340,7 +340,7 @@ namespace ArConImport {
 			int i = 1;
 			while(curNode.MoveNext()) {
 				progressDlg.OverallText = ResourceHelper.GetString("strLoading") + story.Building.Props.ObjectName +
-					", " + story.Props.ObjectName + ", " + Brivelin.CyAEC.ResourceHelper.GetString("strSupport") + " " +
+					", " + story.Props.ObjectName + ", " + ResourceHelper.GetString("strSupport") + " " +
 					(i++);
 				XPathNodeIterator subNodes = curNode.Current.Select("Type");
 				subNodes.MoveNext();
@@ -396,18 +396,18 @@ namespace ArConImport {
 			int i = 1;
 			while(curNode.MoveNext()) {
 				progressDlg.OverallText = ResourceHelper.GetString("strLoading") + story.Building.Props.ObjectName +
-					", " + story.Props.ObjectName + ", " + Brivelin.CyAEC.ResourceHelper.GetString("strWall") + " " +
+					", " + story.Props.ObjectName + ", " + Torvolio.CaltaRa.ResourceHelper.GetString("strWall") + " " +
 					(i++);
 				//Creation of wall is about here
 				XPathNodeIterator subNodes = curNode.Current.Select("Type");
 				subNodes.MoveNext();
 				int typeTruth = XmlConvert.ToInt32(subNodes.Current.InnerXml);
 
-				WallType type = WallType.Normal;
+				WallType type = WallType.Outer;
 				// Export types 0 and 1 become normal walls, and anything above 1 becomes an
 				// interior wall.
 				if(typeTruth > 1) {
-					type = WallType.Interior;
+					type = WallType.CarryingInner;
 				}
 
 				BasePropertiesCollList propsList =
@@ -420,7 +420,7 @@ namespace ArConImport {
 					wallProps = new BaseWallProperties(typeof(BaseWall), (int)type, true);
 					CyDialogDefaultsEventArgs args = new CyDialogDefaultsEventArgs();
 					args.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-						CyConfigCategoryType.Properties, wallProps)];
+						CyConfigCategoryType.DefaultDialogData, wallProps)];
 					wallProps.ReadDefaults(args);
 				}
 
@@ -617,7 +617,7 @@ namespace ArConImport {
 			BaseWindowConstruction bwc = new BaseWindowConstruction(document, wall,
 				trfm, new Vector3(), propsList, false);
 
-			bwc.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Interior].GetNormal());
+			bwc.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Left].GetNormal());
 
 			TextProperties txtSillProps = new TextProperties(typeof(BSillText), 0);
 			CyDialogDefaultsEventArgs defaultArgs = new CyDialogDefaultsEventArgs(txtSillProps, false);
@@ -665,7 +665,7 @@ namespace ArConImport {
 			BaseDoor dr = new BaseDoor(document, wall, trfm, new Vector3(), propsList,
 				false);
 
-			dr.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Interior].GetNormal());
+			dr.RefNormal.CopyValuesFrom(wall.WallSides[WallSideType.Left].GetNormal());
 			return dr;
 		}
 		#endregion

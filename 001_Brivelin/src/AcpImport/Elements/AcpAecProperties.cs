@@ -24,7 +24,7 @@ namespace AcpImport.Elements
 {
 	#region DoorPlacement
 
-	internal class DoorPlacement : ITagPart
+	internal class DoorPlacement : ImportableElement
 	{
 		#region fields
 		private bool swapLR;
@@ -463,7 +463,7 @@ namespace AcpImport.Elements
 
 	#region WallSegmentFinish
 
-	internal class WallSegmentFinish : ITagPart
+	internal class WallSegmentFinish : ImportableElement
 	{
 		#region fields
 		private int lineStyleIndex = -1;
@@ -619,7 +619,7 @@ namespace AcpImport.Elements
 
 	#region TextureMapping
 
-	internal class TextureMapping : ITagPart
+	internal class TextureMapping : ImportableElement
 	{
 		#region fields
 		private int matIndex = -1;

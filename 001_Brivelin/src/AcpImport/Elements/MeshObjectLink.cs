@@ -6,7 +6,7 @@ namespace AcpImport.Elements
 {
 	#region MeshObjectLink
 
-	internal class MeshObjectLink : IObjectData
+	internal class MeshObjectLink : ImportableNode
 	{
 		#region fields
 		private readonly ImportContext importData;
@@ -36,11 +36,11 @@ namespace AcpImport.Elements
 
 			// Mesh files are shared: an already registered file reuses its index, otherwise a new
 			// entry is appended and its index is Count before the add.
-			meshID = data.FindMeshObjectIndex(meshFile);
+			meshID = data.GetMeshObjectIndex(meshFile);
 			if (meshID < 0)
 			{
 				meshID = data.MeshObjects.Count;
-				data.MeshObjects.Add(new ObjectItem(meshFile));
+				data.MeshObjects.Add(new MeshObject(meshFile));
 			}
 		}
 
@@ -63,7 +63,7 @@ namespace AcpImport.Elements
 		#endregion
 
 		#region properties
-		public ObjectItem MeshObjectInfo
+		public MeshObject MeshObjectInfo
 		{
 			get 
 			{

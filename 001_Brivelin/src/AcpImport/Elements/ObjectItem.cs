@@ -1,4 +1,5 @@
 using System;
+using Torvolio.CaltaRa.Elements.Components;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyVisu.Public;

@@ -7,10 +7,12 @@ using Torvolio.CyMath;
 using Torvolio.CyGUI;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
+using Torvolio.CyGUI.PlugIn;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Files;
 using Torvolio.CyVisu.Collections;
-using static DoorDialogs.LightmapFormat;
+using Torvolio.CyCore.Public;
+using static ArConChunkFiles.LightmapFormat;
 
 namespace Torvolio.PlugIns.AcpLoader
 {

@@ -21,17 +21,17 @@ namespace Brivelin.PlugIns.ArConXmlImport
 		public void Initialize(Torvolio.CyPlugIn.IPlugInHost plugInHost)
 		{
 			// add the menu entry
-			Torvolio.CyCore.PlugIn.PlugInMenuEntry theMenuEntry = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), Torvolio.CyCore.PlugIn.MenuCategories.File, Torvolio.CyCore.PlugIn.SubMenuCategories.Import, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuFileImport_Click));
+			Torvolio.CyCore.PlugIn.PlugInMenuEntry theMenuEntry = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), Torvolio.CyCore.PlugIn.MenuCategories.File, Torvolio.CyCore.PlugIn.SubMenuCategories.FileImport, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuFileImport_Click));
 			// The import entry is enabled only while a document is open, since loading targets the
 			// active document.
-			theMenuEntry.Activate = Torvolio.CyCore.PlugIn.MenuEntryActivation.DocumentAvailable;
+			theMenuEntry.Activate = Torvolio.CyCore.PlugIn.MenuEntryActivation.None;
 			plugInHost.MenuAddEntry(theMenuEntry); 
 
 			helpFileName = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
 			// The help entry is added only when the host resolves a help file path.
 			if(helpFileName != null)
 			{
-				Torvolio.CyCore.PlugIn.PlugInMenuEntry menuHelp = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), Torvolio.CyCore.PlugIn.MenuCategories.Help, Torvolio.CyCore.PlugIn.SubMenuCategories.PlugIns, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuShowHelp_Click));
+				Torvolio.CyCore.PlugIn.PlugInMenuEntry menuHelp = new Torvolio.CyCore.PlugIn.PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), Torvolio.CyCore.PlugIn.MenuCategories.Help, Torvolio.CyCore.PlugIn.SubMenuCategories.HelpPlugIn, new Torvolio.CyCore.PlugIn.MenuEntryEventHandler(mnuShowHelp_Click));
 				plugInHost.MenuAddEntry(menuHelp); 
 			}
 
@@ -78,14 +78,14 @@ namespace Brivelin.PlugIns.ArConXmlImport
 			} 
 		}
 		
-		private void mnuFileImport_Click(Torvolio.CyCore.IView view)
+		private void mnuFileImport_Click(Torvolio.CyCore.IView view, string command)
 		{
 			Torvolio.PrilaZo.IO.IORegister ioReg = Torvolio.PrilaZo.IO.IOManager.IORegistry[this.ioRegistryIndex];
 			Torvolio.CyGUI.CyOpenFileDialog d = new Torvolio.CyGUI.CyOpenFileDialog(ioRegistryIndex, ioReg.Loaders);
 
 			// The initial folder comes from the DAT register's default paths, not from this
 			// plug-in's register.
-			Torvolio.PrilaZo.IO.IORegister theDATRegister = Torvolio.PrilaZo.IO.IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.DAT];
+			Torvolio.PrilaZo.IO.IORegister theDATRegister = Torvolio.PrilaZo.IO.IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Document];
 
 			// set initial directory to be the user open path
 			theDATRegister.DefaultPaths.GetDefaultPath();
@@ -104,7 +104,7 @@ namespace Brivelin.PlugIns.ArConXmlImport
 				xl.Load(d.ChosenFile, Torvolio.CyCore.Application.ActiveDocument);
 		}
 
-		private void mnuShowHelp_Click(Torvolio.CyCore.IView view)
+		private void mnuShowHelp_Click(Torvolio.CyCore.IView view, string command)
 		{
 			System.Windows.Forms.Help.ShowHelp (Torvolio.CyCore.Application.MDIForm, helpFileName, System.Windows.Forms.HelpNavigator.TableOfContents);
 		}

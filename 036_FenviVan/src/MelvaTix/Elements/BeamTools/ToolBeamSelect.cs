@@ -45,7 +45,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                 return LeaveObject();
             }
             //shift-Taste
-            else if( e.KeyCode == Keys.ShiftKey && IsSelectionOverLineEnabled ) {
+            else if( e.KeyCode == Keys.ShiftKey && IsNotSingleSelection ) {
                 ShiftSelectionActive = true;
                 return Tool.Result.Done;
             }
@@ -190,7 +190,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
             ViewMapGeo.ContextMenuAddItem( menu, "-", null, null, null, Shortcut.None, true, 1 );
 
             // Menu positions 2 and 3 exist only when selecting over a line is allowed.
-            if( IsSelectionOverLineEnabled ) {
+            if( IsNotSingleSelection ) {
                 ViewMapGeo.ContextMenuAddItem( menu, Strings.mnuToolBeamSelectionOverLine, new System.EventHandler( this.Menu_BeamSelectionOverLine ), null,
                     null, Shortcut.None, true, 2 );
                 ViewMapGeo.ContextMenuAddItem( menu, "-", null, null, null, Shortcut.None, true, 3 );

@@ -44,7 +44,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 		}
 
 
-		internal override void UpdateTargetBeams()
+		internal override void DrawTarget()
 		{
 			CursorBeamSelect cur = this.Cursor as CursorBeamSelect;
 			if (cur == null)

@@ -49,7 +49,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			}
 		}
 
-		internal override void UpdateTargetBeams()
+		internal override void DrawTarget()
 		{
 			CursorBeamSelect cur = this.Cursor as CursorBeamSelect;
 			if (cur == null)
@@ -212,7 +212,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			}
 			FireOnSelectedObject(this, new ToolEventSenderArgs(pln));
 			
-			this.UpdateTargetBeams();
+			this.DrawTarget();
 			return Result.GoOn;
 		}
 	}

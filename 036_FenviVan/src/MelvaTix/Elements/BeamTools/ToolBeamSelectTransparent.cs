@@ -55,7 +55,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			base.OnDeactivate(result);
 		}
 		
-		internal override void UpdateTargetBeams()
+		internal override void DrawTarget()
 		{
 			CursorBeamSelect cur = this.Cursor as CursorBeamSelect;
 			if (cur == null)

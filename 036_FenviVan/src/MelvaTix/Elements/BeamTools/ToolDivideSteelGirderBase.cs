@@ -70,7 +70,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 
 			baseBeamArea.multiTool3D = this;
 
-			if (baseBeamArea.ShowDialog() == DialogResult.OK)
+			if (baseBeamArea.ShowDialog() == System.Windows.Forms.DialogResult.OK)
 			{
 				AECElement parent = this.mAecParent;
 				if (parent != null)

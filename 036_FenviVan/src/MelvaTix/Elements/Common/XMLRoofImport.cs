@@ -8,6 +8,7 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements.Roof;
 
 using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements;

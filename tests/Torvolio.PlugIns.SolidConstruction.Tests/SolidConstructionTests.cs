@@ -1,0 +1,111 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.Remoting.Messaging;
+using System.Runtime.Remoting.Proxies;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.CySolid.Csg;
+using Torvolio.CyVisu.Public;
+using Torvolio.PlugIns.SolidConstruction.Tools;
+using Xunit;
+using Application = Torvolio.CyCore.Application;
+
+namespace Torvolio.PlugIns.SolidConstruction.Tests
+{
+    /// <summary>The window (IMDIParent) and the view the user clicks in (IViewMapGeo) take every call and do nothing.</summary>
+    class Model : RealProxy
+    {
+        Model(Type type) : base(type) { }
+
+        public static T Of<T>() => (T)new Model(typeof(T)).GetTransparentProxy();
+
+        public override IMessage Invoke(IMessage msg)
+        {
+            var call = (IMethodCallMessage)msg;
+            Type t = ((MethodInfo)call.MethodBase).ReturnType;
+            return new ReturnMessage(t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null, null, 0, null, call);
+        }
+
+        /// <summary>A new document as the start and NewDocument make it.</summary>
+        public static Document NewDocument()
+        {
+            PrilaZo.GlobalConfig.Initialize();
+            PrilaZo.VersionResources.Initialize();
+            PrilaZo.IO.IOManager.Initialize();
+            PrilaZo.GlobalConfig.ReadExeConfigFile();
+            Application.Initialize();
+            Application.RegisterCoreBaseObjectTypes();
+            Application.RegisterCoreBaseProperties();
+            CyVisu.Public.SceneManager.StartupInitialize();
+            Application.MDIParent = Of<IMDIParent>();
+            AECManager.Initialize();
+            var doc = new Document();
+            Application.DocList.Add(doc);
+            doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);
+            doc.DocUndoManager.Activate();
+            return doc;
+        }
+    }
+
+    public class SolidConstructionTests
+    {
+        static void Click(Tool tool, Vector3 point)
+        {
+            typeof(Tool).GetField("currentViewMap", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(tool, Model.Of<IViewMapGeo>());
+            typeof(Tool).GetMethod("TransferPoint", BindingFlags.NonPublic | BindingFlags.Instance, null, new[] { typeof(Vector3) }, null)
+                .Invoke(tool, new object[] { point });
+        }
+
+        static List<BaseSolidConstruction> Solids(Document doc) =>
+            doc.GetSelectableFoils().Cast<BFoil>().SelectMany(f => f.BaseObjectList.OfType<BaseSolidConstruction>()).ToList();
+
+        /// <summary>The host finds and initializes the plug-in; its box tool places a box per click, and the
+        /// difference tool replaces two boxes overlapping by half by one solid of half a box's volume.</summary>
+        [Fact]
+        public void BoxToolPlacesBoxesAndTheDifferenceToolCutsOneFromTheOther()
+        {
+            Document doc = Model.NewDocument();
+            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            File.Copy(typeof(SolidConstruction).Assembly.Location, Path.Combine(dir, "Torvolio.PlugIns.SolidConstruction.dll"));
+            try
+            {
+                Application.PlugInHost.CollectPlugIns(dir);
+                Application.InitializePlugIns();
+            }
+            finally
+            {
+                Directory.Delete(dir, true);
+            }
+            PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(SolidConstruction).FullName);
+            Assert.True(data.Initialized, string.Join("|", Application.PlugInHost.LoadErrors));
+
+            BFoil foil = doc.GetSelectableFoils().Cast<BFoil>().First();
+            var boxTool = new SolidToolOnePoint(doc, foil, PrimitiveType.Box, false);
+            Click(boxTool, new Vector3(0, 0, 0));
+            BaseSolidConstruction first = Solids(doc).Single();
+            IBounds box = first.Solids.GetBounds();
+            double width = box.BoxMax.x - box.BoxMin.x, volume = first.Solids[0].Volume();
+            Assert.True(volume > 0);
+            Click(boxTool, new Vector3(width / 2, 0, 0));
+            BaseSolidConstruction second = Solids(doc).Single(s => s != first);
+
+            var difference = new BooleanTool(doc, foil, BooleanOperation.Difference, first);
+            ((List<BaseSolidConstruction>)typeof(BooleanTool).GetField("otherOperands", BindingFlags.NonPublic | BindingFlags.Instance)
+                .GetValue(difference)).Add(second);
+            Assert.Equal(Tool.Result.Done, difference.Finish(false));
+
+            BaseSolidConstruction result = Solids(doc).Single();
+            Assert.Equal(volume / 2, result.Solids[0].Volume(), 6);
+            Assert.Equal(box.BoxMin.x, result.Solids.GetBounds().BoxMin.x, 6);
+            Assert.Equal(box.BoxMin.x + width / 2, result.Solids.GetBounds().BoxMax.x, 6);
+        }
+    }
+}
