@@ -147,6 +147,29 @@ namespace Torvolio.CyRoof
     }
 
     /// <summary>
+    /// The first edge on which the point lies (within useTol) and along which the direction does
+    /// not run, i.e. the edge a ray in that direction meets at the point; null when there is none.
+    /// </summary>
+    public CyRoofEdge FindEdge(Vector3 point, Vector3 dir, double useTol)
+    {
+      foreach (Vector3 item in Points)
+      {
+        CyRoofEdge edge = item as CyRoofEdge;
+        Vector3 end = edge == null ? null : edge.P2;
+        if (end == null || !Vector3.OnLineSegment(point, edge, end, useTol))
+        {
+          continue;
+        }
+        if (dir != null && (end - edge).IsParallelTo(dir))
+        {
+          continue;
+        }
+        return edge;
+      }
+      return null;
+    }
+
+    /// <summary>
     /// The first edge other than the one given, of the type (-1: any type), on which the point
     /// lies (within useTol; no point: any edge of the type); null when there is none.
     /// </summary>

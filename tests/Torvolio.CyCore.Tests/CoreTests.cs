@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.Remoting;
 using System.Runtime.Remoting.Messaging;
 using System.Runtime.Remoting.Proxies;
 using Torvolio.CyCore.Graphics2D;
@@ -15,12 +16,19 @@ using Xunit;
 
 namespace Torvolio.CyCore.Tests
 {
-    /// <summary>The main window as CyCore sees it (IMDIParent): it takes every call and does nothing.</summary>
-    class MainWindow : RealProxy
+    /// <summary>The main window as CyCore sees it (IMDIParent): a plain form that takes every IMDIParent call and
+    /// does nothing; its active child is the view a test opens in it (<see cref="View"/>).</summary>
+    class MainWindow : RealProxy, IRemotingTypeInfo
     {
         static bool set;
+        static readonly System.Windows.Forms.Form form = new System.Windows.Forms.Form();
+        public static IView View;
 
-        MainWindow() : base(typeof(IMDIParent)) { }
+        MainWindow() : base(typeof(System.Windows.Forms.Form)) { }
+
+        public string TypeName { get; set; }
+
+        public bool CanCastTo(Type type, object o) => type == typeof(IMDIParent) || type.IsInstanceOfType(form);
 
         public static void Set()
         {
@@ -31,6 +39,8 @@ namespace Torvolio.CyCore.Tests
         public override IMessage Invoke(IMessage msg)
         {
             IMethodCallMessage call = (IMethodCallMessage)msg;
+            if (call.MethodName == "get_ActiveMdiChild") return new ReturnMessage(View, null, 0, call.LogicalCallContext, call);
+            if (call.MethodBase.DeclaringType != typeof(IMDIParent)) return RemotingServices.ExecuteMessage(form, call);
             Type type = ((MethodInfo)call.MethodBase).ReturnType;
             object value = type.IsValueType && type != typeof(void) ? Activator.CreateInstance(type) : null;
             return new ReturnMessage(value, null, 0, call.LogicalCallContext, call);

@@ -34,7 +34,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
         }
 
         /// <summary>A new document as the start and NewDocument make it.</summary>
-        public static Document NewDocument()
+        public static BFoil NewDocument()
         {
             PrilaZo.GlobalConfig.Initialize();
             PrilaZo.VersionResources.Initialize();
@@ -48,9 +48,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             AECManager.Initialize();
             var doc = new Document();
             Application.DocList.Add(doc);
-            doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);
+            var foil = new BFoilInternal(doc, "Work", new WorkingPlane("Work"));
+            doc.AddFoil(foil, true);
             doc.DocUndoManager.Activate();
-            return doc;
+            return foil;
         }
     }
 
@@ -63,15 +64,15 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
                 .Invoke(tool, new object[] { point });
         }
 
-        static List<BaseSolidConstruction> Solids(Document doc) =>
-            doc.GetSelectableFoils().Cast<BFoil>().SelectMany(f => f.BaseObjectList.OfType<BaseSolidConstruction>()).ToList();
+        static List<BaseSolidConstruction> Solids(BFoil foil) => foil.BaseObjectList.OfType<BaseSolidConstruction>().ToList();
 
         /// <summary>The host finds and initializes the plug-in; its box tool places a box per click, and the
         /// difference tool replaces two boxes overlapping by half by one solid of half a box's volume.</summary>
         [Fact]
         public void BoxToolPlacesBoxesAndTheDifferenceToolCutsOneFromTheOther()
         {
-            Document doc = Model.NewDocument();
+            BFoil foil = Model.NewDocument();
+            Document doc = foil.Document;
             string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
             File.Copy(typeof(SolidConstruction).Assembly.Location, Path.Combine(dir, "Torvolio.PlugIns.SolidConstruction.dll"));
@@ -87,22 +88,21 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(SolidConstruction).FullName);
             Assert.True(data.Initialized, string.Join("|", Application.PlugInHost.LoadErrors));
 
-            BFoil foil = doc.GetSelectableFoils().Cast<BFoil>().First();
             var boxTool = new SolidToolOnePoint(doc, foil, PrimitiveType.Box, false);
             Click(boxTool, new Vector3(0, 0, 0));
-            BaseSolidConstruction first = Solids(doc).Single();
+            BaseSolidConstruction first = Solids(foil).Single();
             IBounds box = first.Solids.GetBounds();
             double width = box.BoxMax.x - box.BoxMin.x, volume = first.Solids[0].Volume();
             Assert.True(volume > 0);
             Click(boxTool, new Vector3(width / 2, 0, 0));
-            BaseSolidConstruction second = Solids(doc).Single(s => s != first);
+            BaseSolidConstruction second = Solids(foil).Single(s => s != first);
 
             var difference = new BooleanTool(doc, foil, BooleanOperation.Difference, first);
             ((List<BaseSolidConstruction>)typeof(BooleanTool).GetField("otherOperands", BindingFlags.NonPublic | BindingFlags.Instance)
                 .GetValue(difference)).Add(second);
             Assert.Equal(Tool.Result.Done, difference.Finish(false));
 
-            BaseSolidConstruction result = Solids(doc).Single();
+            BaseSolidConstruction result = Solids(foil).Single();
             Assert.Equal(volume / 2, result.Solids[0].Volume(), 6);
             Assert.Equal(box.BoxMin.x, result.Solids.GetBounds().BoxMin.x, 6);
             Assert.Equal(box.BoxMin.x + width / 2, result.Solids.GetBounds().BoxMax.x, 6);

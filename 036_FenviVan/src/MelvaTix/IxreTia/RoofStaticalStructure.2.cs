@@ -127,11 +127,11 @@ namespace FenviVan.MelvaTix.IxreTia
                     {
                         // Only roof border edges trim here; crease edges are handled by
                         // TrimRafterEndsInCrease.
-                        if (edge.mEdgeOnBegin != null && edge.mEdgeOnBegin.Info.TypeID == (int) eCyRoofEdgeType.BORDER)
+                        if (edge.mEdgeOnBegin != null && edge.mEdgeOnBegin.Info.TypeID == CyRoofEdgeInfo.EDGE_Verge)
                         {
                             PlaceSawOnEdge(purlin, 0, edge.mEdgeOnBegin, ref zChanged);
                         }
-                        if (edge.mEdgeOnEnd != null && edge.mEdgeOnEnd.Info.TypeID == (int) eCyRoofEdgeType.BORDER)
+                        if (edge.mEdgeOnEnd != null && edge.mEdgeOnEnd.Info.TypeID == CyRoofEdgeInfo.EDGE_Verge)
                         {
                             PlaceSawOnEdge(purlin, 1, edge.mEdgeOnEnd, ref zChanged);
                         }
@@ -160,9 +160,9 @@ namespace FenviVan.MelvaTix.IxreTia
                 foreach (BaseRoofSection roofSection in roof.FindChildren(typeof (BaseRoofSection), true))
                 {
                     var section = roofSection;
-                    GetRoofSectionProjection(section, ref purlins);
+                    CreateSectionAxes(section, ref purlins);
                 }
-                DeleteCollinsPartsInPurlins(purlins);
+                RemoveOverlappingAxes(purlins);
 
                 // Crease projection rays are refreshed after the collinear parts are deleted and
                 // before clipping and trimming use them.
@@ -270,9 +270,7 @@ namespace FenviVan.MelvaTix.IxreTia
             // that axis the plane does not rise across the width and 0 is returned.
             if (Util.Abs(Util.Abs(Vector3.DotProduct(Vector3.Normalize(purlin.Dir), planeVy)) - 1.0) > 1e-5)
             {
-                // The plane normal is taken as planeVy * planeVx, so it depends on this library's
-                // meaning of * between vectors.
-                PlanePN plane = new PlanePN(new Vector3(), planeVy * planeVx);
+                PlanePN plane = new PlanePN(new Vector3(), Vector3.CrossProduct(planeVy, planeVx));
                 Vector3 axleVx = new Vector3(-purlin.Dir.y, purlin.Dir.x, 0);
                 axleVx.Normalize();
                 // Two vertical rays at the section's side faces, half the width left and right of
@@ -312,7 +310,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     PlanePN projPlane = null;
                     if (Util.Abs(Util.Abs(Vector3.DotProduct(Vector3.Normalize(purlin.Dir), planeVy)) - 1.0) > 1e-5)
                     {
-                        PlanePN plane = new PlanePN(new Vector3(), planeVy * planeVx);
+                        PlanePN plane = new PlanePN(new Vector3(), Vector3.CrossProduct(planeVy, planeVx));
 
                         Vector3 axleVy = new Vector3(-purlin.Dir.y, purlin.Dir.x, 0);
                         axleVy.Normalize();
@@ -513,7 +511,7 @@ namespace FenviVan.MelvaTix.IxreTia
                             var w = start.GetDistanceTo(end);
                             NcNode node = new NcTree().Root.CreateBeamNode(true,
                                 ResourceHelper.GetString("strRafter"),
-                                mat2, w, inter, width, height, 0);
+                                mat2, w, inter, eAxisPosture.eTopMiddle, width, height, 0);
                             if (node != null)
                             {
                                 // The end points carry the crease edge they were cut on, whose tag
@@ -692,7 +690,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                         var hitP2D0 = (wallLoc.InterSection(projPlane));
                         hitP2D0.z += victHei;
-                        var saw2D0 = n.BeamTrimOnPlane(hitP2D0, projPlane, null, 0);
+                        var saw2D0 = n.CNC_RequestSaw(hitP2D0, projPlane, null, 0, CncSaws.eVCutTyp.automatic);
 
                         var paraSaw = saw2D0 as CncSaws.ParaBaseSaw;
                         if (paraSaw == null) continue;

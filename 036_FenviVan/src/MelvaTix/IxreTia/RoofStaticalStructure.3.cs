@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Linq;
 using System.Drawing;
 using System.Windows.Forms;
@@ -609,15 +609,15 @@ namespace FenviVan.MelvaTix.IxreTia
                   if ((axis.isCutedOnHipEdge) && (axis.isCutedOnValleyEdge))
                      {
                      // Rafters touching neither hip nor valley keep their existing name.
-                     axis.parentBeam.Bough.Name = bbs;
+                     axis.parentBeam.Bough.Name = strJackrafterDouble;
                      }
                   else if ((axis.isCutedOnHipEdge) && (!axis.isCutedOnValleyEdge))
                      {
-                     axis.parentBeam.Bough.Name = bbr;
+                     axis.parentBeam.Bough.Name = strJackrafter;
                      }
                   else if ((!axis.isCutedOnHipEdge) && (axis.isCutedOnValleyEdge))
                      {
-                     axis.parentBeam.Bough.Name = bbt;
+                     axis.parentBeam.Bough.Name = strJackrafterValley;
                      }
 
                   (axis.parentBeam as BConstructionalElement).ConstructSolidGeometry();
@@ -707,11 +707,11 @@ namespace FenviVan.MelvaTix.IxreTia
             // clip axes by other axes
             if (a.CreaseProperties.Data.CreaseReference.CurvePoints == null)
                {
-               ClipAxesStraight(a , b);
+               _Create_Purlin_Nodes(a , b);
                }
             else
                {
-               ClipAxesCurved(a , b);
+               _Create_Rafter_Nodes(a , b);
                }
 
             RayXYZArray newRayz = new RayXYZArray();
@@ -858,11 +858,11 @@ namespace FenviVan.MelvaTix.IxreTia
             // Hall construction roofs skip the rafter axis preparation.
             if (roof == null)
                {
-               PrepareRafterAxes(a , relevantrays , d , e);
+               CreateTimberPackedPieceOrTrimmerJoist(a , relevantrays , d , e);
                }
             else if (roofshape.ShapeProps.IsHallConstruction == false)
                {
-               PrepareRafterAxes(a , relevantrays , d , e);
+               CreateTimberPackedPieceOrTrimmerJoist(a , relevantrays , d , e);
                }
 
             // Get all Beams and clip them by axes.
@@ -969,7 +969,7 @@ namespace FenviVan.MelvaTix.IxreTia
                return true;
                }
 
-            RayXYZArray rafterAxes = RafterLine(a , b);
+            RayXYZArray rafterAxes = GetLocalRaftersOnCrease(a , b);
 
             foreach (Object o in a.SurfacePolygons)
                {

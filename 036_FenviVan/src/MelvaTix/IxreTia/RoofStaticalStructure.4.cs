@@ -63,10 +63,10 @@ namespace FenviVan.MelvaTix.IxreTia
                     if (Util.Abs(o.x - e.x) < dz)
                     {
                         // Horizontal share of the ray direction: a ray rising 3 for every 4
-                        // horizontal has length 5, giving 0.8. It scales the height from bcl so
+                        // horizontal has length 5, giving 0.8. It scales the height from GetPurlinBevel so
                         // the expected local z matches a sloped ray.
                         double horizontalRatio = Util.Sqrt((ray.Dir.x * ray.Dir.x) + (ray.Dir.y * ray.Dir.y)) / ray.Dir.Length;
-                        double expectedZ = this.bcl(crease.CreaseProperties.Data.Rafter.Width, rootMatrix, ray) * horizontalRatio;
+                        double expectedZ = GetPurlinBevel(crease.CreaseProperties.Data.Rafter.Width, rootMatrix, ray) * horizontalRatio;
                         if (Util.Abs((double)(o.z - expectedZ)) > 0.001)
                             continue;
                     }
@@ -75,13 +75,13 @@ namespace FenviVan.MelvaTix.IxreTia
                     arrayXYZ.Add(new RayXYZ(true, o, e));
                 }
             }
-            // Duplicates are removed keeping the first occurrence, since bcj returns non-null when
+            // Duplicates are removed keeping the first occurrence, since FindJointedAxisOnCrease returns non-null when
             // a matching ray is already in the unique list. Input order therefore decides which of
             // two matching rays survives.
             RayXYZArray unique = new RayXYZArray();
             foreach (RayXYZ candidate in arrayXYZ.Rays)
             {
-                if (this.bcj(candidate, unique) == null)
+                if (this.FindJointedAxisOnCrease(candidate, unique) == null)
                     unique.Add(candidate);
             }
             arrayXYZ = unique;
@@ -157,7 +157,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     if ((object)p != null)
                     {
 
-                        // The J tag of the source rafter is carried on the new ray. bcv is
+                        // The J tag of the source rafter is carried on the new ray. ClipAxesBySurfaces is
                         // expected to keep it so the loop below can find the parent beam and the
                         // node it filled in.
                         RayXYZ rayXYZ2 = new RayXYZ(false, p, rayXYZ.Dir * d, rayXYZ.Tag);
@@ -172,7 +172,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         if (pp != null)
                         {
                             rayXYZ2.Dir = pp - p;
-                            // The ray is moved into the target crease's local frame, because bcv
+                            // The ray is moved into the target crease's local frame, because ClipAxesBySurfaces
                             // and the surface polygon below both work in that frame.
                             rayXYZ2 = RayXYZ.TransCoordinates(rayXYZ2, matDes);
                             rayXYZ2.Dir.z = 0;
@@ -184,13 +184,13 @@ namespace FenviVan.MelvaTix.IxreTia
 
                 Poly3 poly = des.GetRoofSurface(matDes);
                 Poly3List allTotalHoles = new Poly3List();
-                // The target surface outline is passed in the list of hole polygons that bcv uses
+                // The target surface outline is passed in the list of hole polygons that ClipAxesBySurfaces uses
                 // to clip the rafters.
                 allTotalHoles.Add(poly);
 
                 RoofStaticalStructure r = new RoofStaticalStructure(des.FindParent(typeof(AECRoofElement)) as AECRoofElement);
 
-                RayXYZArray newRaftersLocations = r.bcv(creaseDes, newRaftersDirections, null, allTotalHoles, cutRafters);
+                RayXYZArray newRaftersLocations = r.ClipAxesBySurfaces(creaseDes, newRaftersDirections, null, allTotalHoles, cutRafters);
 
                 if ((object)newRaftersLocations != null)
                 {
@@ -821,7 +821,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     // is treated as enveloping.
                     bool isEnvelope = !(ties[i].Type == eTiePieceType.eRidgeStraps);
 
-                    this.bdl(isEnvelope, chimneyReplacementHoles, group, dz, i, list[i], ref trimmers);
+                    this.TiePieceRuleOutPartOnCrease(isEnvelope, chimneyReplacementHoles, group, dz, i, list[i], ref trimmers);
                     if (list[i].Count > 0)
                     {
                         array.AddRange(list[i]);

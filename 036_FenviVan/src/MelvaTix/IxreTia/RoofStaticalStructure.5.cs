@@ -165,7 +165,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
 
                 // Indices are set on the local copies before they are passed to
-                // TiePieceRuleOutPartOnCrease1.
+                // CreateChimneyTrimmers.
                 SetIndex( localLines);
 
                 localSectionPolyList = new Poly3List();
@@ -182,8 +182,27 @@ namespace FenviVan.MelvaTix.IxreTia
 
                 foreach ( Poly3 crsPoly in localSectionPolyList)
                 {
-                    TiePieceRuleOutPartOnCrease1( matLocal2Global, crsPoly, creaseIndex, localLines, ref trimmerArray);
+                    CreateChimneyTrimmers( matLocal2Global, crsPoly, creaseIndex, localLines, ref trimmerArray);
                 }
+            }
+        }
+
+        /// <summary>
+        /// Gives each tie-piece axis the index of its template among the templates of the list,
+        /// in the order they first appear (one index a tie-piece layer).
+        /// </summary>
+        private static void SetIndex( RayXYZArray lines)
+        {
+            TiePieceCollection templates = new TiePieceCollection();
+            foreach ( RayXYZ axis in lines.Rays)
+            {
+                ab.TiePieceInfo info = axis.Tag as ab.TiePieceInfo;
+                if ( info == null)
+                    continue;
+                int index = templates.IndexOf( info.tiePieceTemplate);
+                if ( index < 0)
+                    index = templates.Add( info.tiePieceTemplate);
+                info.TemplateIndex = index;
             }
         }
 
@@ -271,7 +290,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                     // Trimmer axes are gathered for every cache, but tie-piece axes of upward tie
                     // pieces are dropped below.
-                    TiePieceRuleOutPartOnCrease( cache2, ref localTiePieceAxList, ref trimmerAxList);
+                    SplitTiePiecesAtChimneys( cache2, ref localTiePieceAxList, ref trimmerAxList);
 
                     if ( localTiePieceAxList.Count > 0 && !isUpwardTiePiece)
                         tiePieceAxList.AddRange( localTiePieceAxList);

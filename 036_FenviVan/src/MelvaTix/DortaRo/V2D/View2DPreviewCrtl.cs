@@ -236,7 +236,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                 return null;
             }
 
-            bool tmp = obj.Select(view_123d.ViewMan);
+            obj.Select(view_123d.ViewMan);
 
             return obj;
         }
@@ -251,7 +251,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                 return;
             }
 
-            bool tmp = obj.Deselect(view_123d.ViewMan);
+            obj.Deselect(view_123d.ViewMan);
         }
 
         /// <summary>

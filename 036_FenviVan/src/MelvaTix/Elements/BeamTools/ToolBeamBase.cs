@@ -340,7 +340,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             // roof surface.
                             foreach (RayXYZ rayXYZ in roofStaticalStructure.CalculateRafterJoints(baseRoofCrease, existingRafters, baseObjectCollList, redundancyLst).Rays)
                             {
-                                ncRafterJoint ncRafterJoint = rayXYZ.Tag as ncRafterJoint;
+                                ab.RafterBeamInfo ncRafterJoint = rayXYZ.Tag as ab.RafterBeamInfo;
                                 BaseNcBeamProperties properties = new BaseNcBeamProperties(ncRafterJoint.parentBeam.BeamProperties, ncRafterJoint.ncNode);
                                 BeamRafter beamRafter3 = baseRoofCrease.CreateRafter(document, properties);
                                 beamRafter3.Document = base.Document;
@@ -353,8 +353,8 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             {
                                 foreach (RayXYZ rayXYZ2 in redundancyLst.Rays)
                                 {
-                                    TrimmerJoint trimmerJoint = rayXYZ2.Tag as TrimmerJoint;
-                                    BaseNcBeamProperties properties2 = new BaseNcBeamProperties(BeamTrimmerJoint.GetTrimmerBeamProperties(trimmerJoint.ParentAECElement, trimmerJoint.location), trimmerJoint.ncNode);
+                                    ab.TrimmerInfo trimmerJoint = rayXYZ2.Tag as ab.TrimmerInfo;
+                                    BaseNcBeamProperties properties2 = new BaseNcBeamProperties(BeamTrimmerJoint.GetBaseCreationNcBeamProperties(trimmerJoint.ParentAECElement, trimmerJoint.location), trimmerJoint.ncNode);
                                     BeamTrimmerJoint beamTrimmerJoint = new BeamTrimmerJoint(document, properties2);
                                     beamTrimmerJoint.Document = base.Document;
                                     beamTrimmerJoint.ConstructSolidGeometry();

@@ -97,7 +97,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			if (copyNodes && source.mNode != null)
 			{
 				destination.mNode = source.mNode.Clone(null) as NcNode;
-				AECEvents.FireOnCreateBoxElement(destination, new AECEventArgs(source.mNode.boxObject));
+				AECEvents.FireOnCreateBoxElement(destination, new AECEventArgs(source.mNode.SolidObject));
 			}
 		}
 

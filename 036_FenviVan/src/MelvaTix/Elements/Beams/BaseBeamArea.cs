@@ -38,6 +38,18 @@ namespace FenviVan.MelvaTix.Elements.Beams
     protected ISceneNode visuContainer;
     protected IMaterial areaMaterial;
 
+    /// <summary>
+    /// How an area is inserted: insert_divide and insert_equal are the sub types of its divide
+    /// properties (variable or equal spacing); roof_auto_placed is the manual-status flag of an
+    /// area placed by the automatic roof structure (ComponentManuelFlags.roofAutoPlaced).
+    /// </summary>
+    public enum InsertFlags
+    {
+      insert_divide = 0,
+      insert_equal = 1,
+      roof_auto_placed = (int)ComponentManuelFlags.roofAutoPlaced
+    }
+
     public BaseBeamArea(Document doc, BeamDivideProperties properties, Matrix34 trans)
       : base(doc)
     {

@@ -84,7 +84,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
       try
       {
         Document doc = theTool.Document;
-        InputFoilInterface foil = theTool.FoilRef;
+        BFoil foil = theTool.FoilRef;
         string undoText = theTool.UndoTextRef;
       }
       catch(Exception ex)

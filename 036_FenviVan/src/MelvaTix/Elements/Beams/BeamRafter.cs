@@ -111,7 +111,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             try
             {
                 Document doc = theTool.Document;
-                BaseFoil _refBFoil = theTool.FoilRef;
+                BFoil _refBFoil = theTool.FoilRef;
                 string _refUndotxt = theTool.UndoTextRef;
                 
                 // Die Kopie erstellen, damit nicht die Eigenschaften des ersten Sparrens fuer alle anderen verwendet werden.
@@ -432,8 +432,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     if( rayArray != null && rayArray.Rays.Count > 0 )
                     {
                         // Only the first result ray is used; its tag is expected to hold the
-                        // NcTransfo with the new node.
-                        NcTransfo trans = rayArray.Item(0).Tag as NcTransfo;
+                        // rafter beam info with the new node.
+                        ab.RafterBeamInfo trans = rayArray.Item(0).Tag as ab.RafterBeamInfo;
                         node = trans.ncNode;
 
                         NcTree tree = new NcTree();

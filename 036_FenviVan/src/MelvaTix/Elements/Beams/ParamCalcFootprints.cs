@@ -178,7 +178,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             pDes.borderAxisMeasureEnd = pSrc.borderAxisMeasureEnd;
             pDes.useBorderMeasures = pSrc.useBorderMeasures;
         }
-        internal void CopyParams(ParamFieldDivider pDes, ParamFieldDivider pSrc)
+        internal void TransferValuesTo(ParamFieldDivider pDes, ParamFieldDivider pSrc)
         {
             Copy(pDes, pSrc);
         }

@@ -75,20 +75,20 @@ namespace FenviVan.MelvaTix.Elements.Common
             if (preInitialize)
             {
                 // The design-time path only loads the size and text from resources and skips
-                // OnInitializeComponent. PostInitialize completes the setup later.
+                // InitializeComponent. PostInitialize completes the setup later.
                 preInitialized = true;
                 System.Resources.ResourceManager resources = new System.Resources.ResourceManager(this.GetType());
                 preInitSize = (Size)resources.GetObject("$this.Size");
                 preInitText = resources.GetString("$this.Text");
                 return;
             }
-            OnInitializeComponent();
+            InitializeComponent();
         }
 
         public override void PostInitialize()
         {
             base.PostInitialize();
-            OnInitializeComponent();
+            InitializeComponent();
         }
 
         protected override void Dispose(bool disposing)
@@ -783,7 +783,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                     // edit. On finishing it is used to restore the original when width or height
                     // changed.
                     mCutOutBeamProperties = mCutOutBeamOriginalComponent.NcBeamProperties.Clone() as AECNcNodeElementProperties;
-                    NcStruct bough = mProps.Bough;
+                    Torvolio.CyNcStruct.NcNode bough = mProps.Bough;
                     mBeamCenter = new NcPage(bough, Torvolio.CyNcStruct.eRefPageTyp.eCenter, true);
                     // The nine offsets are computed once, from the cross-section as it is at this
                     // point. Size changes made later in the dialog do not recompute them.

@@ -60,7 +60,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 			}
 			else
 			{
-				InitializePage();
+				InitializeComponent();
 			}
 		}
 		
@@ -238,7 +238,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 			base.PostInitialize();
 			
 			// Builds the controls deferred by the lazy constructor.
-			this.InitializePage();
+			this.InitializeComponent();
 		}
 		
 		#region SetGUI_content

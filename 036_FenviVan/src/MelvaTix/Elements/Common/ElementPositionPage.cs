@@ -65,7 +65,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 			}
 
 			// Initialize user controls and components
-            InitializeComponent();
+            AdditionalInitializeComponent();
 		}
 
 		#region Clean up resources

@@ -217,7 +217,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         public override int AddChildElement(IAECElement childElement, bool undoRedo)
         {
             var result = base.AddChildElement(childElement, undoRedo);
-            BaseRoofShape.abq(childElement, this);
+            BaseRoofShape.TreatRoofElementAsSectionPart(childElement, this);
             return result;
         }
 
@@ -301,7 +301,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             // Children are always cloned recursively, whatever types and recursive values the
             // caller passes.
             var baseDormerShape = base.CloneWithChildren(null, true, recursiveStop, guidsBeOver) as BaseDormerShape;
-            BaseRoofShape.abn(baseDormerShape, this);
+            BaseRoofShape.CopyRoofCollectionRecursive(baseDormerShape, this);
             if (baseDormerShape != null)
             {
                 // Wall references are remapped after cloning so the copied sections point at the
@@ -377,7 +377,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 {
                     dormerShapeProperties.ClearBuffer();
                 }
-                BaseRoofShape.ack(this);
+                BaseRoofShape.SetSectionParents(this);
             }
             catch (Exception ex)
             {
@@ -833,8 +833,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     foreach (var baseObject2 in baseRoofSection3.FindChildren(typeof(BaseRoofCrease), true))
                     {
                         var baseRoofCrease = (BaseRoofCrease)baseObject2;
-                        baseRoofCrease.yy();
-                        baseRoofCrease.yz();
+                        baseRoofCrease.ClearRoofWindows();
+                        baseRoofCrease.ClearRoofPanels();
                     }
                     baseRoofSection3.ConstructSolidGeometry();
                 }

@@ -509,7 +509,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			if (IsInvisibleByMutator())
 				return;
 
-			BConstructionalElementInsertSolid2DRep(viewMan, lineProperties, fillProperties);
+			base.InsertSolid2DRep(viewMan, lineProperties, fillProperties);
 		}
 
 		/// <summary>
@@ -732,7 +732,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 				int progressMaximum;
 				BaseObjectCollList roofSectionList;
-				CalculateProgressDialogValues(calcTimberDetails, showProgress, out progressMaximum, out roofSectionList);
+				PrepareConstructSolidGeometry(calcTimberDetails, showProgress, out progressMaximum, out roofSectionList);
 
 				this.WithRoofStructure = false;   // reset
 
@@ -904,7 +904,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			if (null == customTasks)
 				throw new BaseArgumentNullException("customTasks");
 
-			customTasks.Add(new CustomTask(FenviVan.MelvaTix.Utilities.ResourceHelper.GetString("strDissolveConflatedRoofs"), DissolveMergeGroup, Shortcut.None));
+			customTasks.Add(new CustomTask(FenviVan.MelvaTix.ResourceHelper.GetString("strDissolveConflatedRoofs"), DissolveMergeGroup, Shortcut.None));
 			return true;
 		}
 

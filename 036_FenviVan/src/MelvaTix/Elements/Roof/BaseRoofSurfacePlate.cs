@@ -351,7 +351,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
                 BaseDormerShape bd = baseRoofSurface.FindParent(typeof(BaseDormerShape)) as BaseDormerShape;
                 // A surface inside a dormer is clipped against the dormer's base outline,
-                // projected to plan. Otherwise the parent roof shape's outline is used.
+                // projected to plan. Otherwise the outline contours of the roof shape's story are used.
                 if (bd != null)
                 {
                     roofProfilList = new Poly2List();
@@ -371,7 +371,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     BaseRoofShape brs = baseRoofSurface.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
                     // A surface with neither a dormer nor a roof shape parent throws here, and the
                     // error is logged by the catch below.
-                    roofProfilList = brs.bjg;
+                    roofProfilList = brs.TempOutLineConturs;
 
                     actRoof = (AECRoofElement)brs;
                 }

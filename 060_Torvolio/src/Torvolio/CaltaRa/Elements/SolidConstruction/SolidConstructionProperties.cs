@@ -370,8 +370,6 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
 
 		public Solid CreateSolid()
 		{
-			// This tree is created and discarded; it has no effect on the result.
-			new CsgTree(PrimitiveType.Complex);
 			// A single leaf is computed without texture transforms; combined trees pass the whole
 			// list so each leaf uses its own.
 			if (solidTree.Root.IsLeaf)

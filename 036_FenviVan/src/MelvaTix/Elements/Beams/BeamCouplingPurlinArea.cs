@@ -1,0 +1,55 @@
+using System;
+using System.Runtime.Serialization;
+using Torvolio.CyCore;
+using Torvolio.CyMath;
+using Torvolio.CyRoof;
+
+namespace FenviVan.MelvaTix.Elements.Beams
+{
+  /// <summary>
+  /// Beam area of the coupling (hall) purlins of a crease: the purlins run across the rafters, its
+  /// frame is the crease frame turned about z, and it lies under a cladding surface of the crease.
+  /// </summary>
+  [Serializable]
+  public class BeamCouplingPurlinArea : BaseBeamArea
+  {
+    // the cladding surface the purlins carry; set again by the crease on every rebuild
+    [NonSerialized]
+    private CyRoofSurface claddingSurface;
+
+    public BeamCouplingPurlinArea(Document doc, BeamDivideProperties properties, Matrix34 trans)
+      : base(doc, properties, trans)
+    {
+    }
+
+    public BeamCouplingPurlinArea(BeamCouplingPurlinArea src)
+      : base(src)
+    {
+      claddingSurface = src.claddingSurface;
+    }
+
+    public BeamCouplingPurlinArea(SerializationInfo info, StreamingContext context)
+      : base(info, context)
+    {
+    }
+
+    public override object Clone()
+    {
+      return new BeamCouplingPurlinArea(this) { objectGuid = Guid.NewGuid() };
+    }
+
+    public override object CloneUndo()
+    {
+      return CloneWithChildren(null, true, null, true) as BeamCouplingPurlinArea;
+    }
+
+    /// <summary>
+    /// The cladding surface (world coordinates) the purlins of this area carry.
+    /// </summary>
+    public CyRoofSurface CladdingSurface
+    {
+      get { return claddingSurface; }
+      set { claddingSurface = value; }
+    }
+  }
+}
