@@ -174,7 +174,7 @@ namespace Torvolio.CyCore
 			this.objectProps = new BasePropertiesCollList(source.objectProps.Count);
 			foreach (BaseProperties props in source.objectProps)
 			{
-				this.objectProps.Add(props);
+				this.objectProps.Add((BaseProperties)props.Clone());
 			}
 			this.referencedObjects = new BaseObjectCollList(source.referencedObjects);
 			this.referencingObjects = new BaseObjectCollList();

@@ -373,6 +373,23 @@ namespace FenviVan.MelvaTix.IxreTia
 				return false;
 			}
 		}
+		/// <summary>
+		/// The two cut planes at one end of a hip or valley beam (the low end, or the high end when
+		/// atEnd is set) where it meets two neighbouring edges: each a vertical plane through the
+		/// middle of its neighbour's ray. When both neighbours run the same way in plan the V has no
+		/// edge, and the first plane alone cuts the end.
+		/// </summary>
+		private void GetCutPlanes(bool atEnd, global::Torvolio.CyNcStruct.NcNode bough, global::Torvolio.CyMath.Vector3 lowPoint, global::Torvolio.CyMath.Vector3 highPoint, ref global::Torvolio.CyRoof.CyRoofEdge edge1, ref global::Torvolio.CyRoof.CyRoofEdge edge2, ref global::Torvolio.CyNcStruct.Lib3D.RayXYZ ray1, ref global::Torvolio.CyNcStruct.Lib3D.RayXYZ ray2, ref global::Torvolio.CyMath.PlanePN plane1, ref global::Torvolio.CyMath.PlanePN plane2)
+		{
+			global::Torvolio.CyMath.Vector3 normal1 = new global::Torvolio.CyMath.Vector3(0.0 - ray1.Dir.y, ray1.Dir.x, 0.0);
+			global::Torvolio.CyMath.Vector3 normal2 = new global::Torvolio.CyMath.Vector3(0.0 - ray2.Dir.y, ray2.Dir.x, 0.0);
+			plane1 = new global::Torvolio.CyMath.PlanePN(ray1.Org + ray1.Dir * 0.5, global::Torvolio.CyMath.Vector3.Normalize(normal1));
+			plane2 = new global::Torvolio.CyMath.PlanePN(ray2.Org + ray2.Dir * 0.5, global::Torvolio.CyMath.Vector3.Normalize(normal2));
+			if (global::Torvolio.CyMath.Vector3.CrossProduct(plane1.Normal, plane2.Normal).Length < 1E-06)
+			{
+				plane2 = null;
+			}
+		}
 		internal global::Torvolio.CyRoof.CyRoofEdge FindRoofEdge(global::Torvolio.CyMath.Geo3D.Line3 l3, global::Torvolio.CyNcStruct.Lib3D.RayXYZArray rayArray, global::Torvolio.CyRoof.CyRoofEdge roofEdgeOut)
 		{
 			global::Torvolio.CyNcStruct.Lib3D.RayXYZ rayXYZ = FindRay(l3, rayArray, roofEdgeOut);
@@ -621,7 +638,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					baseObjectCollList.Add(element);
 				}
 			}
-			BuildAngleRafters(baseObjectCollList, progressDlg, null, null, raysAngle);
+			Construct_DormerRoofSide(baseObjectCollList, progressDlg, null, null, raysAngle);
 			baseObjectCollList = new global::Torvolio.CyCore.Collections.BaseObjectCollList();
 			foreach (global::Torvolio.CyCore.IBaseObject item in collBeams)
 			{
@@ -659,7 +676,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					// per-beam passes in BuildValleyBoards.
 					progressDlg.OverallMaximum = 3 * (raysAngle.Count + raysValley.Count);
 				}
-				BuildAngleRafters(baseObjectCollList, progressDlg, collBeams, rayAngles, raysAngle);
+				Construct_DormerRoofSide(baseObjectCollList, progressDlg, collBeams, rayAngles, raysAngle);
 				baseObjectCollList = ((global::Torvolio.CaltaRa.Elements.AECElement)roof).FindChildren(typeof(global::FenviVan.MelvaTix.Elements.Beams.BeamValleyBoard), true);
 				BuildValleyBoards(baseObjectCollList, progressDlg, collBeams, rayValleys, raysValley);
 			}
@@ -694,7 +711,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					}
 					// raySearched is shared across the loop. For a board with no match it is
 					// overwritten, but it is not passed on.
-					AddReferenceRay(rayArray, raySearched, edge);
+					RemoveEaveRafter(rayArray, raySearched, edge);
 				}
 				else
 				{

@@ -100,7 +100,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				CyRoofEdge edge = aECElement.Tag as CyRoofEdge;
 				if (edge != null && !aECElement.IsManuel(ComponentManuelFlags.geometrical))
 				{
-					CreateValleyBeamJoints(edge, aECElement);
+					PlaceEdgeCuts(edge, aECElement);
 				}
 				if(progressDialog!=null)
 					progressDialog.OverallValue++;
@@ -152,8 +152,8 @@ namespace FenviVan.MelvaTix.IxreTia
 
 		internal void Construct_Curve_DormerRoofSide(CyProgressDialog progressDialog)
 		{
-			this.Construct_Curve();
-			this.Construct_DormerRoofSide(progressDialog, null, null, null);
+			this.Construct_PrimaryRoofSide();
+			this.BuildAngleAndValleyBeams(progressDialog, null, null, null);
 		}
 
 		internal void Construct_PrimaryRoofSide()

@@ -34,9 +34,9 @@ namespace FenviVan.MelvaTix.IxreTia
 					aecElement.ConstructSolidGeometry();
 				}
 				BaseObjectCollList beamPurlins = this.roof.FindChildren(typeof(BeamPurlin), true);
-				this.PlaceJointsBetweenSections(beamPurlins);
-				this.PlaceJointsBetweenPurlins(beamPurlins);
-				this.PlaceJointsBetweenRidges(beamPurlins);
+				this.CutRaftersAtPurlins(beamPurlins);
+				this.CNCTieBeam_PlaceCncEvent(beamPurlins);
+				this.CNCTie_PlacePurlinCuts(beamPurlins);
 				// Runs after all three joint steps, so an element queued by more than one step is
 				// still rebuilt only after all joints are in.
 				foreach(IBaseObject obj in this.constuctAgainList)

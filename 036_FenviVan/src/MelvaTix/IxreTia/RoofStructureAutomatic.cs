@@ -295,7 +295,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     return true;
                 }
 
-                RayXYZArray ax = castRafterAxis (c, axis1);
+                RayXYZArray ax = GetLocalRaftersOnCrease (c, axis1);
 
                 BaseRoofShape roof = this.roof as BaseRoofShape;
                 if (roof != null && roof.ShapeProps.IsHallConstruction)
@@ -347,7 +347,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 BaseObjectCollList trimList = new BaseObjectCollList ();
                 RayXYZArray axis21 = new RayXYZArray ();
                 RayXYZArray axis22 = new RayXYZArray ();
-                createBeamSplicess1 (cd, trimList, axis21, axis22);
+                BuildAngleAndValleyBeams (cd, trimList, axis21, axis22);
 
                 foreach (BaseObject bo in allTrim)
                 {
@@ -361,11 +361,11 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
 
                 BaseObjectCollList beamList = new BaseObjectCollList ();
-                createBeamSplicess2 (axis21, axis22, beamList);
+                Construct_PrimaryRoofSide (axis21, axis22, beamList);
 
                 // The second pass works on the beams built from the axes gathered in the first
                 // pass.
-                createBeamSplicess1 (cd, beamList);
+                BuildAngleAndValleyBeams (cd, beamList);
 
             }
             catch (Exception e)
@@ -653,7 +653,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				// crease's cladding list. The surface tagged as the parent is the transformed
 				// clone.
 				hallPurlinArea.CladdingSurface = r2;
-				f1.AddChildElement (hallPurlinArea);
+				f1.AddChildElement (hallPurlinArea, false);
 
 				hallPurlinArea.ConstructSolidGeometry ();
 
@@ -667,7 +667,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     BeamCouplingPurlin pur = (BeamCouplingPurlin) ia;
 
-                    hallPurlinArea.AddChildElement (pur);
+                    hallPurlinArea.AddChildElement (pur, false);
                 }
 
 				// Null is returned even on success, and the callers here do not use the result.
@@ -815,7 +815,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				// Prepare for construction
 				RoofShapeProperties bd = ((BaseRoofShape)roof).ShapeProps;
 				bd.IsFreeTimberWork = false;
-				prepareSection ();
+				ClearEdgeComponents ();
 
 				// Prepare Dormer Shapes
 				foreach (BaseObject obj in roof.FindChildren (typeof (BaseRoofSection), false))
@@ -883,7 +883,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				}
 
 				// End Construct
-				finishSection ();
+				FixPartPurlins ();
 
 				// Tie pieces are inserted only in automatic mode. Free timber work is finished by
 				// the roof shape instead.

@@ -177,7 +177,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 		{
 			// The plane passes through the line's first point with the picked normal.
 			Plane fp = new Plane(pln.Normal, l3.p1);
-			BGuide3D objG = new BGuide3D(document, null, l3.p1, l3.p2, false, fp);
+			BGuide3D objG = new BGuide3D(document, Torvolio.CyCore.Guides.GuideLineExtensionType.SraightLineTwoPoint, null, l3.p1, l3.p2, fp);
 			objG.Tag = pln;
 			
 			int count = -1;

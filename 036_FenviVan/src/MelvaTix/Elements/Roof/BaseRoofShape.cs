@@ -3702,7 +3702,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     dormerShape.AddChildElement(wall.Clone() as BaseWall, false);
                 }
                 wallList = dormerShape.FindChildren(typeof(BaseWall), false);
-                dormerShape.AssignWalls(wallList);
+                dormerShape.AdoptWallLayouts(wallList);
                 return dormerShape;
             }
             catch (Exception ex)
