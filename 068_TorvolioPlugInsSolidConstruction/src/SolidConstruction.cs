@@ -185,10 +185,17 @@ namespace Torvolio.PlugIns.SolidConstruction
 			}
 		}
 
+		/// <summary>
+		/// The rectangle lies in a plane the user chooses first (a nested tool whose plane the
+		/// rectangle tool receives).
+		/// </summary>
 		private static void OnRectangleTool(IView view, Guid toolGuid)
 		{
-			if (CanStart(view))
-				Push(view, new SolidToolRectangle(view.Document, view.ActiveFoil, PrimitiveType.Box, IsTool(toolGuid, "Subtraction")));
+			if (!CanStart(view))
+				return;
+			SolidToolRectangle tool = new SolidToolRectangle(view.Document, view.ActiveFoil, PrimitiveType.Box, IsTool(toolGuid, "Subtraction"));
+			Push(view, tool);
+			view.Document.ToolStack.Push(new ToolChoosePlane(view.Document, view.ActiveFoil, ResourceHelper.GetString("strSolidRectangle")), false);
 		}
 
 		private static void OnPolygonTool(IView view, Guid toolGuid)
@@ -252,10 +259,19 @@ namespace Torvolio.PlugIns.SolidConstruction
 				Push(view, new SeparateTool(view.Document, view.ActiveFoil, IsTool(toolGuid, "EditObjectsDissolve")));
 		}
 
+		/// <summary>
+		/// Splits the selected solid; without one, the solid is chosen first (a nested tool whose
+		/// object the split tool receives).
+		/// </summary>
 		private static void OnSplitTool(IView view, Guid toolGuid)
 		{
-			if (CanStart(view))
-				Push(view, new SolidToolSplit3D(view.Document, view.ActiveFoil, null));
+			if (!CanStart(view))
+				return;
+			BaseSolidConstruction subject = view.Document.SelectedObjects.Count == 1 ? view.Document.SelectedObjects[0] as BaseSolidConstruction : null;
+			SolidToolSplit3D tool = new SolidToolSplit3D(view.Document, view.ActiveFoil, subject);
+			Push(view, tool);
+			if (subject == null)
+				view.Document.ToolStack.Push(new ToolChooseObject(view.Document, view.ActiveFoil, ResourceHelper.GetString("strEditObjectsSplit")), false);
 		}
 
 		#endregion

@@ -1,4 +1,5 @@
 using System;
+using System.Windows.Forms;
 using Torvolio.CyCore.Text;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
@@ -26,6 +27,18 @@ namespace Torvolio.CyCore.Measuring
 			if (measured != null && this.Poly.PointCount == 0 && viewMap is ViewMap2D)
 			{
 				this.InsertResultText(measured, viewMap);
+			}
+			return result;
+		}
+
+		public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
+		{
+			Poly3 measured = this.Poly.PointCount >= 2 ? new Poly3(this.Poly) : null;
+			IViewMap startView = this.startViewMap;
+			Result result = base.OnKeyDown(sender, e, viewMap);
+			if (measured != null && e.KeyCode == Keys.Enter && this.Poly.PointCount == 0 && startView is ViewMap2D)
+			{
+				this.InsertResultText(measured, startView);
 			}
 			return result;
 		}

@@ -119,7 +119,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				if (shadeAxis != null && shadeAxis.Count > 0)
 				{
 					BaseObjectCollList l = new BaseObjectCollList ();
-					RoofStaticalStructure.createShadeBeams (crease, shadeAxis, l);
+					RoofStaticalStructure.CreateTrimmerBeam (crease, shadeAxis, l);
 				}
 
 				return beamArea;

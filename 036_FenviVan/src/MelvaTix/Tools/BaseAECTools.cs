@@ -527,7 +527,7 @@ namespace FenviVan.MelvaTix.Tools
         /// further along the view direction. Falls back to the current point when there is no 3D
         /// snap plane or no intersection.
         /// </summary>
-        internal Vector3 currDataPoint(double small) 
+        internal Vector3 GetSpatialPoint(double small) 
 
         {
 
