@@ -280,6 +280,12 @@ namespace Torvolio.CyCore
 		[field: NonSerialized]
 		public event EventHandler CopyToFoil;
 
+		/// <summary>
+		/// Offers the properties dialog of the selection to the subscribers first (see PropertiesDialog).
+		/// </summary>
+		[field: NonSerialized]
+		public event EventHandler<ReroutePropertiesDialogEventArgs> ReroutePropertiesDialog;
+
 		public void RequestCopyToFoil()
 			{
 			EventHandler handler = this.CopyToFoil;
@@ -3392,6 +3398,7 @@ namespace Torvolio.CyCore
 		#region properties dialog
 
 		/// <summary>
+		/// A subscriber of ReroutePropertiesDialog that handles the selection comes first.
 		/// With one selected object, an IDefaultTaskCustomizer takes over its default task.
 		/// Otherwise the object's own dialog opens. Several selected objects share one tree dialog.
 		/// </summary>
@@ -3400,6 +3407,16 @@ namespace Torvolio.CyCore
 			if (this.selectedObjects.Count == 0)
 				{
 				return;
+				}
+
+			if (this.ReroutePropertiesDialog != null)
+				{
+				ReroutePropertiesDialogEventArgs rerouteArgs = new ReroutePropertiesDialogEventArgs(this.selectedObjects);
+				this.ReroutePropertiesDialog(this, rerouteArgs);
+				if (rerouteArgs.called)
+					{
+					return;
+					}
 				}
 
 			if (this.selectedObjects.Count == 1)

@@ -522,9 +522,9 @@ namespace Torvolio.CyCore
 								// skipped for this view map.
 								if (invalidationRectsBBox.IsEmpty)
 								{
-									if (viewMap2D.control_ != null)
+									if (viewMap2D.ViewControl != null)
 									{
-										viewMap2D.control_.Invalidate();
+										viewMap2D.ViewControl.Invalidate();
 										break;
 									}
 								}

@@ -446,7 +446,7 @@ namespace Torvolio.CyCore
 
 		public override void UpdateView(ViewUpdateReason reason, IViewMap viewMap)
 		{
-			Control control = this.control_;
+			Control control = this.ViewControl;
 			if(control == null)
 			{
 				return;
@@ -2589,7 +2589,7 @@ namespace Torvolio.CyCore
 		//
 		//===========================================
 		#region protected methods
-		internal Control control_
+		public virtual Control ViewControl
 		{
 			get
 			{
@@ -2643,7 +2643,7 @@ namespace Torvolio.CyCore
 		public virtual void InvalidateRect(BBox2 invalidationRect, 
 			bool invalidateChildren, bool immediateUpdate)
 		{
-			Control control = this.control_;
+			Control control = this.ViewControl;
 			if(control != null)
 			{
 				// The rectangle is converted to pixels, normalised because y is flipped, and

@@ -120,18 +120,6 @@ namespace Torvolio.CyMath
 
     #region PROPERTIES
 
-    public double X
-    {
-      get { return x; }
-      set { x = value; }
-    }
-
-    public double Y
-    {
-      get { return y; }
-      set { y = value; }
-    }
-
     public object Tag
     {
       get { return tag; }

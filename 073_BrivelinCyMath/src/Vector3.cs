@@ -110,10 +110,6 @@ namespace Torvolio.CyMath
 
     #region PROPERTIES
 
-    public double X { get { return x; } set { x = value; } }
-    public double Y { get { return y; } set { y = value; } }
-    public double Z { get { return z; } set { z = value; } }
-
     public object Tag
     {
       get { return tag; }

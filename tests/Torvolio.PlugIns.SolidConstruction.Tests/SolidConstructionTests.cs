@@ -35,22 +35,24 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
 
         static bool started;
 
-        /// <summary>A new document as the start (once a process) and NewDocument make it.</summary>
+        /// <summary>A new document as NewDocument makes it, after the start (once a process).</summary>
         public static BFoil NewDocument()
         {
-            if (!started) Start();
+            if (!started)
+            {
+                PrilaZo.GlobalConfig.Initialize();
+                PrilaZo.VersionResources.Initialize();
+                PrilaZo.IO.IOManager.Initialize();
+                PrilaZo.GlobalConfig.ReadExeConfigFile();
+                Application.Initialize();
+                Application.RegisterCoreBaseObjectTypes();
+                Application.RegisterCoreBaseProperties();
+                CyVisu.Public.SceneManager.StartupInitialize();
+                Application.MDIParent = Of<IMDIParent>();
+                AECManager.Initialize();
+                started = true;
+            }
             var doc = new Document();
-            PrilaZo.VersionResources.Initialize();
-            PrilaZo.IO.IOManager.Initialize();
-            PrilaZo.GlobalConfig.ReadExeConfigFile();
-            Application.Initialize();
-            Application.RegisterCoreBaseObjectTypes();
-            Application.RegisterCoreBaseProperties();
-            CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = Of<IMDIParent>();
-            AECManager.Initialize();
-            started = true;
-        }
             Application.DocList.Add(doc);
             var foil = new BFoilInternal(doc, "Work", new WorkingPlane("Work"));
             doc.AddFoil(foil, true);
@@ -111,21 +113,22 @@ namespace Torvolio.PlugIns.SolidConstruction.Tests
             Assert.Equal(box.BoxMin.x, result.Solids.GetBounds().BoxMin.x, 6);
             Assert.Equal(box.BoxMin.x + width / 2, result.Solids.GetBounds().BoxMax.x, 6);
         }
-        /// <summary>The rectangle tool, given a vertical plane facing -y, builds a box whose base spans the
+
+        /// <summary>The rectangle tool, given a vertical plane facing -x, builds a box whose base spans the
         /// rectangle drawn in that plane and whose height stands out along the plane's normal.</summary>
         [Fact]
         public void RectangleToolStandsTheBoxOnTheRectangleInItsPlane()
         {
             BFoil foil = Model.NewDocument();
             var tool = new SolidToolRectangle(foil.Document, foil, PrimitiveType.Box, false);
-            tool.ResultingObject = new Plane(new Vector3(0, -1, 0), new Vector3(0, 0, 0));
+            tool.ResultingObject = new Plane(new Vector3(-1, 0, 0), new Vector3(0, 0, 0));
             tool.OnDataReceived(Tool.Result.Object);
             Click(tool, new Vector3(0, 0, 0));
-            Click(tool, new Vector3(2, 0, 1));
+            Click(tool, new Vector3(0, 2, 1));
 
             IBounds b = Solids(foil).Single().Solids.GetBounds();
-            Assert.Equal(new[] { 0.0, 2, 0, 1, 0 }, new[] { b.BoxMin.x, b.BoxMax.x, b.BoxMin.z, b.BoxMax.z, b.BoxMax.y }.Select(v => Math.Round(v, 6) + 0.0));
-            Assert.True(b.BoxMin.y < -0.1);
+            Assert.Equal(new[] { 0.0, 2, 0, 1, 0 }, new[] { b.BoxMin.y, b.BoxMax.y, b.BoxMin.z, b.BoxMax.z, b.BoxMax.x }.Select(v => Math.Round(v, 6) + 0.0));
+            Assert.True(b.BoxMin.x < -0.1);
         }
     }
 }

@@ -230,7 +230,7 @@ namespace RoofBarTools
                         base.P1 = p1;
                         base.P2 = p2;
 
-                        this.InsertRafter(true, this.rafterPropsExList);
+                        this.InsertBar(true, this.rafterPropsExList);
                     }
 
                     // Each rafter ends the tool's cycle: the plane is cleared and the next click
@@ -238,13 +238,13 @@ namespace RoofBarTools
                     return ResetTool();
                 }
 
-                return Result.CONTINUE;
+                return Result.GoOn;
             }
             catch
             {
                 // Any failure inside the insert path ends in ERROR without reset, so the current
                 // state stays.
-                return Result.ERROR;
+                return Result.Abort;
             }
         }
 
@@ -282,7 +282,7 @@ namespace RoofBarTools
             this.Referenceplane = null;
             this.RefEdge = null;
 
-            return Result.CONTINUE;
+            return Result.GoOn;
         }
     }
 }

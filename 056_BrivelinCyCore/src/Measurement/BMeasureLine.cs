@@ -210,7 +210,7 @@ namespace Torvolio.CyCore.Measurement
 
 			// the dimension line runs past both ends
 			this.InsertSegment(viewMan, d1.AddedToPoint(props.ExtensionLength, direction.Inverted()),
-				d2.AddedToPoint(props.ExtensionLength, direction), LineProperties.Default);
+				d2.AddedToPoint(props.ExtensionLength, direction), props.LineProps);
 
 			foreach (Vector2 end in new Vector2[] { d1, d2 })
 			{

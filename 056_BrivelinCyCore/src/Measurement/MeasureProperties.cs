@@ -25,6 +25,7 @@ namespace Torvolio.CyCore.Measurement
 		private double guideLength;
 		private double marginLength;
 		private double extensionLength;
+		private LineProperties lineProps;
 		private LineProperties guideLineProps;
 		private LineProperties marginLineProps;
 		private LineProperties sectionGuideLineProps;
@@ -57,6 +58,7 @@ namespace Torvolio.CyCore.Measurement
 			this.guideLength = BMeasure.perpendicularLength;
 			this.marginLength = BMeasure.diameter;
 			this.extensionLength = BMeasure.extensionLength;
+			this.lineProps = new LineProperties();
 			this.guideLineProps = new LineProperties();
 			this.marginLineProps = new LineProperties();
 			this.sectionGuideLineProps = new LineProperties();
@@ -88,6 +90,7 @@ namespace Torvolio.CyCore.Measurement
 			this.marginLineProps = (LineProperties)info.GetValue("MarginLineProps", typeof(LineProperties));
 			this.sectionGuideLineProps = (LineProperties)info.GetValue("SectionGuideLineProps", typeof(LineProperties));
 			this.heightFillProps = (FillProperties)info.GetValue("HeightFillProps", typeof(FillProperties));
+			this.lineProps = (LineProperties)info.GetValue("LineProps", typeof(LineProperties));
 			this.decimalPlaces = info.GetInt32("DecimalPlaces");
 			this.roundLastPlace05 = info.GetBoolean("RoundLastPlace05");
 			this.showMeasureUnit = info.GetBoolean("ShowMeasureUnit");
@@ -150,6 +153,14 @@ namespace Torvolio.CyCore.Measurement
 			set { this.extensionLength = value; }
 		}
 
+		/// <summary>
+		/// The dimension line itself.
+		/// </summary>
+		public LineProperties LineProps
+		{
+			get { return this.lineProps; }
+			set { this.lineProps = value ?? new LineProperties(); }
+		}
 		public LineProperties GuideLineProps
 		{
 			get { return this.guideLineProps; }
@@ -359,6 +370,7 @@ namespace Torvolio.CyCore.Measurement
 			target.guideLength = this.guideLength;
 			target.marginLength = this.marginLength;
 			target.extensionLength = this.extensionLength;
+			target.lineProps = new LineProperties(this.lineProps);
 			target.guideLineProps = new LineProperties(this.guideLineProps);
 			target.marginLineProps = new LineProperties(this.marginLineProps);
 			target.sectionGuideLineProps = new LineProperties(this.sectionGuideLineProps);
@@ -404,6 +416,7 @@ namespace Torvolio.CyCore.Measurement
 			info.AddValue("MarginLineProps", this.marginLineProps);
 			info.AddValue("SectionGuideLineProps", this.sectionGuideLineProps);
 			info.AddValue("HeightFillProps", this.heightFillProps);
+			info.AddValue("LineProps", this.lineProps);
 			info.AddValue("DecimalPlaces", this.decimalPlaces);
 			info.AddValue("RoundLastPlace05", this.roundLastPlace05);
 			info.AddValue("ShowMeasureUnit", this.showMeasureUnit);

@@ -151,8 +151,8 @@ namespace DortaRo.Elements.SlabElements
       // Every modification, including unknown ones, is allowed.
       switch (modification)
       {
-        case ResizeModifications.Shortening:
-        case ResizeModifications.ByHeight:
+        case ResizeModifications.Width:
+        case ResizeModifications.Height:
         default:
           return true;
       }
@@ -210,7 +210,7 @@ namespace DortaRo.Elements.SlabElements
     public override object GetUpdateData(TreeMutationReason reason)
     {
       // Insertion sends no update data; all other reasons pass this element.
-      if (reason == TreeMutationReason.ElementInserted)
+      if (reason == TreeMutationReason.Inserted)
       {
         return null;
       }
@@ -330,7 +330,7 @@ namespace DortaRo.Elements.SlabElements
     {
       // Allows moving, rotating, expanding in any direction and changes of height or Z axis. Any
       // other modification is refused.
-      if (FlagSet.AnyFlagsSet((int)modification, (int)Modifications.Moved))
+      if (FlagSet.AnyFlagsSet((int)modification, (int)Modifications.Move))
       {
         return true;
       }
@@ -338,17 +338,17 @@ namespace DortaRo.Elements.SlabElements
       {
         return true;
       }
-      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.Expanded |
-                                                      Modifications.ExpandedXNegative |
-                                                      Modifications.ExpandedXpositive |
-                                                      Modifications.ExpandedYNegative |
-                                                      Modifications.ExpandedYPositive)))
+      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.Resize |
+                                                      Modifications.Resize |
+                                                      Modifications.Resize |
+                                                      Modifications.Resize |
+                                                      Modifications.Resize)))
       {
         return true;
       }
-      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.UpdatedHeight |
-                                                      Modifications.UpdatedZAxisX |
-                                                      Modifications.UpdatedZAxisY)))
+      if (FlagSet.AnyFlagsSet((int)modification, (int)(Modifications.Resize |
+                                                      Modifications.RotateX |
+                                                      Modifications.RotateY)))
       {
         return true;
       }
@@ -541,7 +541,7 @@ namespace DortaRo.Elements.SlabElements
         }
         else if (viewMan is ViewManSection)
         {
-          bool isManuall = Brivelin.PrilaZo.FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.Manual);
+          bool isManuall = Brivelin.PrilaZo.FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical);
 
           Brivelin.AECPlus.AECEventArgs args = new Brivelin.AECPlus.AECEventArgs(viewMan, Brivelin.AECPlus.eAECEventArgsDescription.Slab);
           // A handler may supply the section line style through args.returnedData; otherwise

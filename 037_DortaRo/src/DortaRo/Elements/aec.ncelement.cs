@@ -151,7 +151,7 @@ namespace DortaRo.Elements
         public override object GetUpdateData(TreeMutationReason reason)
         {
             // Posture changes send no update data to tree dependants.
-            if (reason == TreeMutationReason.posture)
+            if (reason == TreeMutationReason.Transformed)
                 return null;
 
             return this;
@@ -183,14 +183,14 @@ namespace DortaRo.Elements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.ResetFireSurface:
+                    case DialogChangeReason.NonVisualParamChanged:
                         this.UpdateFireSurface();
                         break;
 
-                    case DialogChangeReason.UserDataTable:
+                    case DialogChangeReason.Unknown:
                         break;
 
-                    case DialogChangeReason.Other:
+                    case DialogChangeReason.VisualParamChanged:
                         this.ConstructSolidGeometry();
                         this.visualizationObject = this.CreateVisualizationObject();
                         break;
@@ -209,7 +209,7 @@ namespace DortaRo.Elements
                 {
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.Insert:
+                        case BaseObjectEventDescription.Inserted:
                             {
                                 NcElement ncEle = eventSender as NcElement;
                                 // A guid is added only once, so repeated Insert events do not
@@ -229,8 +229,8 @@ namespace DortaRo.Elements
                                 }
                             }
                             break;
-                        case BaseObjectEventDescription.Translation:
-                        case BaseObjectEventDescription.Rotation:
+                        case BaseObjectEventDescription.Moved:
+                        case BaseObjectEventDescription.Rotated:
                             // Moving or turning a cutting element drops it from the edit list, so
                             // the cut no longer applies.
                             if (this.DiffElementGuids.Count > 0)
@@ -269,7 +269,7 @@ namespace DortaRo.Elements
             catch (Exception ex)
             {
                 // Errors are logged and the base notification still runs.
-                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
+                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
             }
 
             base.OnBaseObjectNotification(eventArgs);
@@ -295,7 +295,7 @@ namespace DortaRo.Elements
                                 this.Document.ViewManInsert(this as BaseObject, true);
                             }
                             break;
-                        case BaseObjectEventDescription.ChangeState:
+                        case BaseObjectEventDescription.Changed:
                             {
                                 this.Document.ViewManRemove(this as BaseObject, true);
                                 if (this.visualizationObject != null)
@@ -311,7 +311,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
+                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
             }
             base.UpdateModified(eventArgs);
         }
@@ -407,7 +407,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
+                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
             }
         }
 
@@ -426,7 +426,7 @@ namespace DortaRo.Elements
         public void CallUpdateModifiedObjectChanged()
         {
             // Sent as ChangeState, which always rebuilds, whatever the edit list holds.
-            this.UpdateModified(new BaseObjectEventArgs(this, BaseObjectEventDescription.ChangeState, null));
+            this.UpdateModified(new BaseObjectEventArgs(this, BaseObjectEventDescription.Changed, null));
         }
 
         public void CreateNcElementViewObject()
@@ -440,7 +440,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
+                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
             }
         }
         public void CopyMaterialFrom(AECMaterial material)
@@ -466,7 +466,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
+                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
             }
         }
 
@@ -563,7 +563,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
+                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
             }
         }
         #endregion

@@ -161,7 +161,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
                 // The view is always rebuilt here at the current control size. Any objects or zoom
                 // state held by the previous View2DPsiImage are not carried over, apart from
                 // zoomRect, which is re-applied below.
-                view_123d = new View2DPsiImage(this, new BBox3(0.0, 1.0), new Rectangle(0, 0, Width, Height));
+                view_123d = new View2DPsiImage(this, new BBox3(0.0, 0.0, 0.0, 1.0, 1.0, 1.0), new Rectangle(0, 0, Width, Height));
 
                 if (view_123d.ViewMan == null)
                 {
@@ -372,9 +372,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             BasePoly basePoly = new BasePoly(view_123d.ViewFoil.Document,
                 true,
                 new Poly3(poly),
-                props,
-                false,
-                false
+                props
                 );
             basePoly.DrawingPriority = drawingPriority;
 
@@ -395,8 +393,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             BaseLine line3d = new BaseLine(view_123d.ViewFoil.Document,
                 true,
                 new Vector3(line.p1), new Vector3(line.p2),
-                prop,
-                false);
+                prop);
 
             AddBaseObject(line3d);
         }

@@ -425,7 +425,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                     if (roofCreaseProperties.Data.CreaseReference is CyDormerCreaseTrapezoidal)
                     {
                         double levelZ = ((baseRoofCrease.FindParent(typeof(BaseRoofShape)) as BaseRoofShape) as AECRoofElement).GetLevelZ();
-                        CyRoofEdge cyRoofEdge = rSurface.RoofSurface.FindEdge(RoofEdgeTyp.Global);
+                        CyRoofEdge cyRoofEdge = rSurface.RoofSurface.FindEdge(4);
                         Matrix34 global = baseRoofCrease.GetGlobalMatrix();
                         Matrix34 matrix = Matrix34.Invert(global);
                         Line3 axis = new Line3(cyRoofEdge, cyRoofEdge.P2);

@@ -556,7 +556,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 
                         foreach (RayXYZ ray in myXYZArray.Rays)
                         {
-                            NcLine line = ray.Tag as NcLine;
+                            ab.RafterBeamInfo line = ray.Tag as ab.RafterBeamInfo;
 
                             BaseNcBeamProperties nodeProps = new BaseNcBeamProperties(line.parentBeam.BeamProperties, line.ncNode);
 
@@ -572,10 +572,10 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                         {
                             foreach (RayXYZ ray in rays.Rays)
                             {
-                                NcJointLine line = ray.Tag as NcJointLine;
+                                ab.TrimmerInfo line = ray.Tag as ab.TrimmerInfo;
 
                                 BaseNcBeamProperties nodeProps = new BaseNcBeamProperties(
-                                    BeamTrimmerJoint.GetIntersectDatas(line.ParentAECElement, line.location),
+                                    BeamTrimmerJoint.GetBaseCreationNcBeamProperties(line.ParentAECElement, line.location),
                                     line.ncNode);
 
                                 BeamTrimmerJoint trimmer = new BeamTrimmerJoint(this.document,

@@ -389,10 +389,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
       NcNode rafterElem = null;
       foreach (NcNode elem in Bough.Clients)
       {
-        if (elem.Typ == (int)NcTyp.BeamPart
-        || elem.Typ == (int)NcTyp.BeamBolt)
+        if (elem.Typ == Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.eVALLEY_CUT
+        || elem.Typ == Torvolio.CyNcStruct.NcNodeTypes.CNCMachineTyp.eHIP_RIDGE_CUT)
         {
-          // Only a BeamPart or BeamBolt child on the BahnLast page shifts the measurement ray. The
+          // Only a valley or hip ridge cut child on the top page shifts the measurement ray. The
           // ray is then clipped to the edge end points projected onto it.
           if (elem.RefPageTyp == eRefPageTyp.eTop)
           {
@@ -556,12 +556,12 @@ namespace FenviVan.MelvaTix.Elements.Beams
           case 8:
           case 9:
           {
-            this.Bough.Typ = (int)NcTyp.BarAngleValley;
+            this.Bough.Typ = Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eVALLEYRAFTER;
             break;
           }
           default:
           {
-            this.Bough.Typ = (int)NcTyp.BarAngleHip;
+            this.Bough.Typ = Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eHIPRAFTER;
             break;
           }
         }

@@ -218,9 +218,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
             if (FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties))    // S
                 return true;
 
-            // PurlinAffectModifications is accepted as well, unlike the rafter, so the changes it
-            // holds can reach Transform.
-            if (FlagSet.AnyFlagsSet(modification, NcConstants.PurlinAffectModifications))
+            // A move is accepted as well, unlike the rafter, so it can reach Transform.
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Move))
                 return true;
 
             if (FlagSet.AnyFlagsSet(modification, Modifications.Scale | 

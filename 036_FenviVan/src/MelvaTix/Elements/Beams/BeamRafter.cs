@@ -151,7 +151,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             rayLeft = rayRight = null;
             try
             {
-                var physpage = new NcPage( Bough );
+                var physpage = new NcPage( Bough, eRefPageTyp.eNULL );
                 // The reference edges lie at half the width to each side and half the height up,
                 // along the beam axis; these are the edges the real top edges are matched against.
                 var rayOrgLeft   = physpage.GetRay( 0.5 * physpage.sizeY, 0.5 * physpage.sizeZ );

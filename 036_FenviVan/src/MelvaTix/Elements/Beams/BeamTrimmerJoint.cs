@@ -575,7 +575,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     // once one matches.
                     foreach (Guid guid in this.ReferencedGuids)
                     {
-                        AECElement aecEle = owner.abb.GetByKey(guid) as AECElement;
+                        AECElement aecEle = owner.Document.FindBaseObjectByGuid(guid) as AECElement;
                         if (aecEle != null)
                         {
                             return aecEle;
@@ -642,7 +642,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     // later callers.
                     if (mBaseCreationNcBeamProperties == null)
                     {
-                        mBaseCreationNcBeamProperties = (BaseNcBeamProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseNcBeamProperties), BaseProperties.eBasePropertiesType.Creation);
+                        mBaseCreationNcBeamProperties = (BaseNcBeamProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseNcBeamProperties), 0);
                         if (mBaseCreationNcBeamProperties == null)
                         {
                             // If the application has no creation properties, a FreeTimber set is

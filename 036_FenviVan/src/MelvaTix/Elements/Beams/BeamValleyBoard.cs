@@ -265,7 +265,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // through the ray start, so the frame origin lies on the edge's plan line.
                 Vector3 vector5 = new RayXYZ(false, vector4, Torvolio.CyMath.Vector3.Normalize(vector3)).InterSection(planePN3);
                 Vector3 point = new Vector3(vector2.x, vector2.y, 0.0);
-                Torvolio.CyMath.Vector3.PiercingVertialWidthPlane(point * new Vector3(-vector3.y, vector3.x, 0.0), planePN2.Point, planePN2.Normal);
+                Torvolio.CyMath.Vector3.PiercingVertialWidthPlane(point + new Vector3(-vector3.y, vector3.x, 0.0), planePN2.Point, planePN2.Normal);
                 // Composed right to left: the beam frame starts in the neighbour surface's crease
                 // frame, is moved to the section point at height EditionHeight plus Width (minus
                 // Width again when flipped), turned about Z to follow the edge in plan, then
@@ -467,7 +467,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 }
                 vector = rayXYZArray.Item(0).Org;
                 vector2 = rayXYZArray.Item(rayXYZArray.Count - 1).Org;
-                NcNode ncNode = new NcTree().Root.CreateBeamNode(true, ResourceHelper.GetString("strCurvedValleyBoard"), matrix, source.Length, vector3List, eAxisPosture.eBottomMiddle, beamProperties.Width, beamProperties.Height, 0, true);
+                NcNode ncNode = new NcTree().Root.CreateBeamNode(true, ResourceHelper.GetString("strCurvedValleyBoard"), matrix, source.Length, vector3List, eAxisPosture.eBottomMiddle, beamProperties.Width, beamProperties.Height, 0);
                 // The node carries a ray between the first and last unswept points, tagged with
                 // the first edge, and the ray origin points back to the node, tying the node to
                 // its source geometry.

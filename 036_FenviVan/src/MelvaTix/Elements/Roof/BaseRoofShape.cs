@@ -1077,8 +1077,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     }
                 }
 
-                // Runs after all sections exist, so the defaults cover every section.
-                props.CreateSectionDefaults();
+                // Runs after all sections exist, so every section is read and justified.
+                props.JustifyRoofSections();
             }
             catch (Exception ex)
             {
@@ -1579,7 +1579,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 {
                     BaseDormerShape d2 = list2[a] as BaseDormerShape;
                     BaseDormerShape d1 = list1[a] as BaseDormerShape;
-                    d1.UpdateOpposites(d2);
+                    d1.CopyWallReferences(d2);
                 }
                 catch (Exception ex)
                 {
@@ -3811,7 +3811,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         SolidObj obj = sol.Tag as SolidObj;
                         if (obj != null && obj.mNcRef != null && obj.mMatrix != null)
                         {
-                            if (obj.mNcRef.Typ == (int)eNcNodeTypes.eNcBeam)
+                            if (obj.mNcRef.Typ == Torvolio.CyNcStruct.NcNodeTypes.AxisTyp.Timber.eRAFTER)
                             {
                                 axisList.Add(new RayXYZ(false, obj.mMatrix.Origin, obj.mMatrix.MultNormalNotNormalize(vec)));
                             }

@@ -807,6 +807,28 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 			}
 		}
+		/// <summary>
+		/// Draws the dormers of this roof again in the 2D views of the document, so that their
+		/// frames follow the rebuilt roof.
+		/// </summary>
+		private void RefreshDormerLevel2DFrames()
+		{
+			if (Document == null)
+				return;
+			BaseObjectCollList dormers = FindChildren(typeof(BaseDormerShape), true);
+			foreach (ViewMan viewMan in Document.ViewManContainer)
+			{
+				ViewMan2D viewMan2D = viewMan as ViewMan2D;
+				if (viewMan2D == null)
+					continue;
+				foreach (IBaseObject iDormer in dormers)
+				{
+					BaseDormerShape dormer = (BaseDormerShape)iDormer;
+					viewMan2D.RemoveBaseObject(dormer, false);
+					viewMan2D.InsertRepresentation(dormer);
+				}
+			}
+		}
 
 
 		/// <summary>

@@ -634,7 +634,7 @@ namespace DortaRo.Common.Tools
         /// The bar runs along the matrix's local x axis for length sizexyz.x, is centred in y, and
         /// hangs below the axis in z. Bars shorter than 0.01 are not drawn.
         /// </summary>
-        void DrawBarEle3D(Matrix34 m, Vector3 sizexyz)
+        protected void DrawBarEle3D(Matrix34 m, Vector3 sizexyz)
         {
             try
             {

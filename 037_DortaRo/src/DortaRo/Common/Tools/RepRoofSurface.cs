@@ -72,7 +72,7 @@ namespace DortaRo.Common.Tools
                     Vector3 org = rayXYZ.Org + direction * position;
                     // Each axis starts on the reference edge and points across the roof in plan,
                     // with no z component. Clipping cuts it to the polygon.
-                    RayXYZ item = new RayXYZ(infinitePoint: false, org, perpendicular);
+                    RayXYZ item = new RayXYZ(withDir: false, org, perpendicular);
                     axes.Add(item);
                 }
                 Poly3List holes = new Poly3List();

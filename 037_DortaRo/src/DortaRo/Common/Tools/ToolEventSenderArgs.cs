@@ -136,7 +136,7 @@ namespace DortaRo.Common.Tools
                this.selTypeList.Add(t);
             }
          }
-         flags = Tool.ToolFlags.autoRedraw;
+         flags = Tool.ToolFlags.NoPointConstruction;
          this.restrictToWorkingPlane = false;
       }
 
@@ -527,9 +527,9 @@ namespace DortaRo.Common.Tools
           return Result.Done;
        }
 
-       public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
+       public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
        {
-          base.UpdateAllViews(ViewUpdateReason.CursorPosition);
+          base.UpdateAllViews(ViewUpdateReason.DrawCursor);
           return base.OnMouseUp(sender, e, viewMap, contextMenu);
        }
 
@@ -539,7 +539,7 @@ namespace DortaRo.Common.Tools
        protected Result LeaveObject()
        {
           this.ResultingObject = this;
-          return Result.leaveObject;
+          return Result.Object;
        }
        #endregion
     }
@@ -547,7 +547,7 @@ namespace DortaRo.Common.Tools
     public class TorvolioToolRectOnPlane : TorvolioTool3dUniversal
     {
        public TorvolioToolRectOnPlane(Document doc, BFoil foil, String undoText, Cursor cursor)
-         : base(doc, foil, undoText, cursor, ExclusiveMode.NotExclusive, ToolPolygon.PolyType.Open)
+         : base(doc, foil, undoText, cursor, ExclusiveMode.Nestable, ToolPolygon.PolyType.Open)
        {
           restrictToWorkingPlane = false;
           referencePlane = null;
@@ -596,7 +596,7 @@ namespace DortaRo.Common.Tools
        public TorvolioToolSelectElements(Document doc, BFoil foil, Tool calledTool, String undoText, Cursor cursor, TypeList selTypeList)
        :base(doc,foil,undoText,calledTool,cursor,selTypeList)
        {
-          this.flags = ToolFlags.autoRedraw;
+          this.flags = ToolFlags.NoPointConstruction;
        }
 
        public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
@@ -624,7 +624,7 @@ namespace DortaRo.Common.Tools
              Tool tool = CalledTool;
              if (tool != null)
              {
-                CalledTool.OnDeactivate(Result.cancel);
+                CalledTool.OnDeactivate(Result.Abort);
              }
           }
           return base.OnKeyDown(sender, e, viewMap);
@@ -635,7 +635,7 @@ namespace DortaRo.Common.Tools
           this.ShiftSelectionActive = false;
           return base.OnKeyUp(sender, e, viewMap);
        }
-       public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
+       public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
        {
           base.OnMouseUp(sender, e, viewMap, contextMenu);
 
@@ -653,7 +653,7 @@ namespace DortaRo.Common.Tools
 	   public override void Menu_ExitClick(object sender, EventArgs e)
        {
           base.Menu_ExitClick(sender, e);
-          this.Document.ToolStack.Pop(Tool.Result.toolDone);
+          this.Document.ToolStack.Pop(Tool.Result.Done);
        }
 
        public void DeSelectObjects(bool updateScreen)
@@ -672,7 +672,7 @@ namespace DortaRo.Common.Tools
           // View managers are disabled while highlights are rebuilt and are re-enabled in the
           // finally block only if this call disabled them. A caller that had already disabled them
           // keeps them disabled.
-          bool viewManNeedsUpdating = this.Document.DisableAllViewMans(ViewManEnableToggleFlags.notify | ViewManEnableToggleFlags.updateScreen);
+          bool viewManNeedsUpdating = this.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates | ViewManEnableToggleFlags.AccumulateUpdates);
           try
           {
              // Every highlight is cleared before the list changes, so objects dropped from the

@@ -346,14 +346,14 @@ namespace DortaRo.Common.Tools
             return new RayXYZ(true, guide3d.P1, guide3d.P2);
         }
         /// <summary>
-        /// Builds a ray from StartPoint-200·dir to StartPoint+200·dir. Both ends come from
-        /// StartPoint, so the ray is centred on the start point and EndPoint only sets the
+        /// Builds a ray from P1-200·dir to P1+200·dir. Both ends come from
+        /// P1, so the ray is centred on the start point and P2 only sets the
         /// direction. Unlike the 3D overload, a 2D guide is always extended.
         /// </summary>
         private RayXYZ GetGuideRay(BGuide guide)
         {
-            Vector3 dir = Vector3.Normalize(guide.EndPoint - guide.StartPoint) * 200;
-            return new RayXYZ(true, guide.StartPoint - dir, guide.StartPoint + dir);
+            Vector3 dir = Vector3.Normalize(guide.P2 - guide.P1) * 200;
+            return new RayXYZ(true, guide.P1 - dir, guide.P1 + dir);
         }
         /// <summary>
         /// Clears only the guide list. The null guide list is the signal that makes
@@ -479,7 +479,7 @@ namespace DortaRo.Common.Tools
                     foreach (SnapData sd in snapInfo)
                     {
                         Trace.WriteLine(" Distance : " + sd.Distance.ToString());
-                        if (sd.Type == SnapData.SnapType.Edge)
+                        if (sd.Type == SnapData.SnapType.Line)
                         {
                             if (sd.SnapLineWC != null)
                             {
@@ -575,8 +575,8 @@ namespace DortaRo.Common.Tools
 
         public virtual void ShowCursorInAllViews()
         {
-            UpdateAllViews(ViewUpdateReason.DrawDynamicFast);
-            UpdateAllViews(ViewUpdateReason.UpdateCursor);
+            UpdateAllViews(ViewUpdateReason.ObjectManipulation);
+            UpdateAllViews(ViewUpdateReason.DrawCursor);
         }
         /// <summary>
         /// Kann in abgeleiteten Klassen den Cursorstil bei Tastendruck ändern
@@ -701,8 +701,8 @@ namespace DortaRo.Common.Tools
                 return;
             bool atWorkRendering = false;
             if (updateScreen && selectedObj.Count > 0)
-                atWorkRendering = doc.DisableAllViewMans((ViewManEnableToggleFlags.DisableRendering |
-                    ViewManEnableToggleFlags.DisableDynamicObjects));
+                atWorkRendering = doc.DisableAllViewMans((ViewManEnableToggleFlags.AccumulateUpdates |
+                    ViewManEnableToggleFlags.AccumulateUpdates));
             try
             {
                 foreach (IBaseObject obj in selectedObj)

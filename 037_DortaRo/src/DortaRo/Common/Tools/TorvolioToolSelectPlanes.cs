@@ -47,7 +47,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 	public TorvolioToolSelectPlanes(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor)
 		: base(doc, foil, undoText, calledTool, cursor, (TypeList)null)
 	{
-		flags = Tool.ToolFlags.ReceivesMouseMove;
+		flags = Tool.ToolFlags.NoPointConstruction;
 		if (cursor == null)
 		{
 			Cursor3dSelectBar cursor3dSelectBar = new Cursor3dSelectBar(this);
@@ -82,7 +82,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		return base.OnKeyUp(sender, e, viewMap);
 	}
 
-	public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
+	public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
 	{
 		base.OnMouseUp(sender, e, viewMap, contextMenu);
 		if (e.Button == MouseButtons.Right && contextMenu != null)
@@ -95,7 +95,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 	public override void Menu_ExitClick(object sender, EventArgs e)
 	{
 		base.Menu_ExitClick(sender, e);
-		base.Document.ToolStack.Pop(Result.ForcePop);
+		base.Document.ToolStack.Pop(Result.Abort);
 	}
 
 	protected Result AddSelectedObject(bool multiSelect, PlanePN pln)

@@ -300,13 +300,13 @@ namespace DortaRo.Elements.BarElements
 				// An unknown case falls through to the singular name. Icap uses the same string as
 				// Normal.
 				default:
-				case TypeNameCase.Normal:
+				case TypeNameCase.Singular:
 					return ResourceHelper.GetString("strBar");
 
 				case TypeNameCase.Plural:
 					return ResourceHelper.GetString("strBars");
 
-				case TypeNameCase.Icap:
+				case TypeNameCase.LongTypeName:
 					return ResourceHelper.GetString("strBar");
 			}
 		}
@@ -321,25 +321,25 @@ namespace DortaRo.Elements.BarElements
 		{
 			// Any of the listed flags means a render update is needed. Selection and no-op also
 			// count, so the extra kept-solid nodes are rebuilt on those too.
-			if (modification.AnyFlagsSet(Modifications.RenderMaterials))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties))
 			{
 				return true;
 			}
 
-			if (modification.AnyFlagsSet(Modifications.ObjectSize
-				| Modifications.ObjectMove
-				| Modifications.ObjectRotation))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Resize
+				| Modifications.Move
+				| Modifications.Rotate))
 			{
 				return true;
 			}
 
-			if (modification.AnyFlagsSet(Modifications.NoOperation
-				| Modifications.Select))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.None
+				| Modifications.AssignProperties))
 			{
 				return true;
 			}
 
-			if (modification.AnyFlagsSet(Modifications.ObjectGeometry))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.TransformMask))
 			{
 				return true;
 			}

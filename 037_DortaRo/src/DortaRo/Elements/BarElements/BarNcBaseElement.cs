@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
+using FenviVan.MelvaTix.Elements;
 using FenviVan.MelvaTix.Elements.Common;
 using FenviVan.MelvaTix.Tools;
 using Torvolio.CaltaRa.Elements;
@@ -140,7 +141,7 @@ namespace DortaRo.Elements.BarElements
         {
             // For a plain update no undo data is returned. Any other reason hands back the element
             // itself as the undo snapshot.
-            if (reason == TreeMutationReason.Update)
+            if (reason == TreeMutationReason.Changed)
                 return null;
             return this;
         }
@@ -186,10 +187,10 @@ namespace DortaRo.Elements.BarElements
                 if (newbbprop.Bough.Clients.Count != oldbbprop.Bough.Clients.Count)
                 {
                     // zusätzliche Winkelbearbeitung -> das wäre als Manuell
-                    newbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefined);
-                    newbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefinedCutAxis);
-                    oldbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefined);
-                    oldbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefinedCutAxis);
+                    newbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
+                    newbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
+                    oldbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
+                    oldbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
                 }
             }
         }
@@ -212,18 +213,18 @@ namespace DortaRo.Elements.BarElements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                case DialogChangeReason.Apply:
+                case DialogChangeReason.ApplyData:
                 {
                     ConstructSolidGeometry();
                     visualizationObject = CreateVisualizationObject();
                     break;
                 }
-                case DialogChangeReason.Style:
+                case DialogChangeReason.VisualParamChanged:
                 {
                     UpdateChildMaterialsMine();
                     break;
                 }
-                case DialogChangeReason.Cancel:
+                case DialogChangeReason.FinishingDialog:
                 {
                     break;
                 }
@@ -275,9 +276,9 @@ namespace DortaRo.Elements.BarElements
             // allowed modifications
             if (FlagSet.AnyFlagsSet(modification, Modifications.Move))
                 return true;
-            if (FlagSet.AnyFlagsSet(modification, Modifications.AreaMove))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Move))
                 return true;
-            if (FlagSet.AnyFlagsSet(modification, Modifications.HeightChanged | Modifications.Changed | Modifications.PropertiesChanged | Modifications.ShapeChanged))
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Resize | Modifications.AssignProperties | Modifications.AssignProperties | Modifications.Stretch))
                 return true;
             if (FlagSet.AnyFlagsSet(modification, Modifications.Orientation | Modifications.Position))
                 return true;
@@ -332,7 +333,7 @@ namespace DortaRo.Elements.BarElements
                     return;
                 if (viewMan is ViewManTopView)
                 {
-                    Boolean manuel = NcBaseProperties.IsManuel(ComponentManuelFlags.BManualDefined);
+                    Boolean manuel = NcBaseProperties.IsManuel(ComponentManuelFlags.geometrical);
                     // lineproperties
                     LineProperties lineProps = null;
 
@@ -349,14 +350,14 @@ namespace DortaRo.Elements.BarElements
                             // polygons, and all of them are persistent, online and
                             // marquee-selectable.
                             if (poly.Contours.Count >= 1)
-                                viewMan.InsertPoly3Ex(this, poly, lineProps, new HatchFillProperties(), V2DObjectBehaviorFlags.Persistent | V2DObjectBehaviorFlags.Online | V2DObjectBehaviorFlags.Marquee);
+                                viewMan.InsertPoly3Ex(this, poly, lineProps, new HatchFillProperties(), V2DObjectBehaviorFlags.Visible | V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.Selectable);
                         }
                     }
                     return;
                 }
                 else if (viewMan is ViewManSection)
                 {
-                    Boolean manuel = FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.BManualDefined);
+                    Boolean manuel = FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical);
                     var param = new AECEventArgs(viewMan, eAECEventArgsDescription.ProvideTopSectionLinestyle);
 
                     // Listeners may supply a section line style. When none is returned, the manual
@@ -455,7 +456,7 @@ namespace DortaRo.Elements.BarElements
         {
             base.OnPastedObject(eventArgs);
             // A pasted part is flagged as manually defined for large-angle cuts.
-            SetManuel(ComponentManuelFlags.BManualDefinedCutLargeAngle);
+            SetManuel(ComponentManuelFlags.geometrical);
         }
 
         ///<summary> Create the visualization object
@@ -595,7 +596,7 @@ namespace DortaRo.Elements.BarElements
                 if (!(Bough.Solids[0] is SolidBrick))
                     return false;
 
-                NcPage page = new NcPage(Bough, eRefPageTyp.WorkingPlan, true);
+                NcPage page = new NcPage(Bough, eRefPageTyp.eTop, true);
                 matrix = page.matrix;
                 boxSize = new Vector3(page.sizeX, page.sizeY, page.sizeZ);
                 return true;
@@ -696,6 +697,80 @@ namespace DortaRo.Elements.BarElements
         }
 
         /// <summary>
+        /// Versetzt die Achse der Rest-Körper bzw. Steckers an den im übergebenen
+        /// Parameter angegebenen Referenzpunkt. Es wird nur der erste Körper
+        /// (Index = 0) bearbeitet. Ausnahme8 es handelt sich um zylindrische
+        /// Tools (Elliptische Schraubbohrung).
+        /// </summary>
+        public static bool MoveAxis(NcNode node, int refPoint)
+        {
+            try
+            {
+                NcBaseSolid solid = node.Solids[0] as SolidBrick;
+                if (solid == null)
+                {
+                    solid = node.Solids[0] as SolidPolyAlongSpline;
+                }
+                if (solid == null)
+                {
+                    solid = node.Solids[0] as SolidCylinder;
+                }
+                if (solid != null)
+                {
+                    // Existing movements are cleared, so repeated calls replace the anchor instead
+                    // of stacking it. A reference point outside the cases leaves no translation at
+                    // all.
+                    solid.Movements.Clear();
+                    switch (refPoint)
+                    {
+                        case 5:
+                            int t = solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)", "-(FabricationWidth/2)");
+                            break;
+                        case 1:
+                            solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)-FabricationAxisDelta", "-(FabricationWidth/2)");
+                            break;
+                        case 2:
+                            solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)+FabricationAxisDelta", "-(FabricationWidth/2)");
+                            break;
+                        case 7:
+                            solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)", "-(FabricationWidth/2)+FabricationAxisUp");
+                            break;
+                        case 4:
+                            solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)-FabricationAxisDelta", "-(FabricationWidth/2)+FabricationAxisUp");
+                            break;
+                        case 3:
+                            solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)+FabricationAxisDelta", "-(FabricationWidth/2)+FabricationAxisUp");
+                            break;
+                        case 8:
+                            // Cases 8, 6 and 0 use half the height for both offsets, unlike the
+                            // others, which use half the width for the second offset.
+                            solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)-FabricationAxisDelta", "-(FabricationHeight/2)");
+                            break;
+                        case 6:
+                            int t2 = solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)+FabricationAxisDelta", "-(FabricationHeight/2)");
+                            break;
+                        case 0:
+                            int t1 = solid.Movements.AddTranslation("Tx", "-(FabricationHeight/2)", "-(FabricationHeight/2)");
+                            break;
+                    }
+                    // The return value of the computation is ignored. Success depends only on the
+                    // solid type.
+                    bool succ = node.ComputeMovementsAndParameter();
+                    return true;
+                }
+                else
+                {
+                    return false;
+                }
+            }
+            catch (Exception ex)
+            {
+                Logging.Log(null, ex.StackTrace, LoggingType.Error);
+                return false;
+            }
+        }
+
+        /// <summary>
         /// moves the bough axis to one of the reference points and update all cncoordinates that refer
         /// to points on the axis
         /// </summary>
@@ -706,7 +781,7 @@ namespace DortaRo.Elements.BarElements
                 ConstructSolidGeometry();
                 // The geometry is rebuilt before the part is flagged manual. When the axis move
                 // fails, nothing changes.
-                SetManuel(ComponentManuelFlags.BManualDefined);
+                SetManuel(ComponentManuelFlags.geometrical);
                 return true;
             }
             return false;
@@ -726,7 +801,7 @@ namespace DortaRo.Elements.BarElements
             // again.
             if (ManualOverride == false)
             {
-                if (IsManuel(ComponentManuelFlags.BManualDefined))
+                if (IsManuel(ComponentManuelFlags.geometrical))
                     return true;
                 return false;
             }

@@ -214,7 +214,7 @@ namespace DortaRo.Elements.BarTools {
 			// after a confirmed insert.
 			BarBaseProperties currProps = new BarBaseProperties(mBarProps);
 			currProps.lenXEditable = lenXEditable;
-			currProps.AxisPosture = CyNcStruct.eAxisPosture.Horizontale;
+			currProps.AxisPosture = CyNcStruct.eAxisPosture.eCenter;
 
 			BarBaseElement newBarElem = NewBarElement(barMat, currProps);
 
@@ -229,7 +229,7 @@ namespace DortaRo.Elements.BarTools {
 				newBarElem.universalTool3D	= this;
 				// The dialog can move P1 and P2 through universalTool3D, which is why the matrix
 				// is rebuilt after OK.
-				if(newBarElem.ShowDialog(CyCore.Application.MDIParent) == DialogResult.OK) {
+				if(newBarElem.ShowDialog(CyCore.Application.MDIParent as IWin32Window) == DialogResult.OK) {
 
 					// Update the geometry.
 					barAxis = new Line3(P1, P2);
@@ -496,7 +496,7 @@ namespace DortaRo.Elements.BarTools {
 		/// ´Cancel the method/tool.
 		/// </summary>
 		public override void Menu_CancelClick(object sender, EventArgs e) {
-			UpdateAllViews(CyCore.ViewUpdateReason.Finish);
+			UpdateAllViews(CyCore.ViewUpdateReason.InvalidateView);
 			document.ToolStack.Pop(CyCore.Tools.Tool.Result.Abort);
 		}
 
@@ -513,7 +513,7 @@ namespace DortaRo.Elements.BarTools {
 
 			// Escape-Taste ist immer eine Abbruch-Taste.
 			if(e.KeyCode == Keys.Escape) {
-				return Tool.Result.Canceled;
+				return Tool.Result.Abort;
 			}
 			else {
 				// Hotkeys work only once at least one point has been placed.

@@ -38,7 +38,7 @@ namespace DortaRo.Elements.BarTools {
 		public BarToolSelect(CyCore.Document doc,CyCore.BFoil foil,CyCore.Tools.Tool calledTool,string undoText,CyCore.Cursors.Cursor cursor, CyCore.Collections.TypeList selTypeList)
 			: base( doc, foil, undoText, calledTool, cursor, selTypeList ) {
 			// The tool is switched off for recurring use.
-			this.flags	= CyCore.Tools.Tool.ToolFlags.RecurringToolOff;
+			this.flags	= CyCore.Tools.Tool.ToolFlags.NoPointConstruction;
 
 			// With no cursor passed, a boxed bar-selection cursor is created so that picked bars
 			// can be highlighted.
@@ -86,7 +86,7 @@ namespace DortaRo.Elements.BarTools {
 		/// <summary>
 		/// Mouse events - right-click!
 		/// </summary>
-		public override CyCore.Tools.Tool.Result OnMouseUp(object sender, MouseEventArgs e,CyCore.IViewMapGeo viewMap,ContextMenuStrip contextMenu) {
+		public override CyCore.Tools.Tool.Result OnMouseUp(object sender, MouseEventArgs e,CyCore.IViewMapGeo viewMap,ContextMenu contextMenu) {
 			base.OnMouseUp(sender,e,viewMap,contextMenu);
 			if(e.Button == MouseButtons.Right && contextMenu != null) {
 				menu	= contextMenu;

@@ -98,7 +98,7 @@ namespace DortaRo.Elements.Pages
                 preInitText = resources.GetString("$this.Text");
             }
             else
-                InitializeColors();
+                InitializeComponent();
         }
 
         protected override void Dispose(bool disposing)
@@ -172,7 +172,7 @@ namespace DortaRo.Elements.Pages
         {
             try
             {
-                textNote.Text = StringResources.Manager.GetString("strCrossSectionTextNote");
+                textNote.Text = Torvolio.PlugIns.RoofConsEx.ResourceHelper.GetString("strCrossSectionTextNote");
                 IBarNcBaseProperties prop = Data as IBarNcBaseProperties;
 
 
@@ -451,11 +451,11 @@ namespace DortaRo.Elements.Pages
         protected override Torvolio.CyGUI.Base.UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.Nothing;
+                return UpdateDialogDataResult.NoOperation;
 
             IBarNcBaseProperties bouProps = Data as IBarNcBaseProperties;
             if (bouProps == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
             UpdateDialogDataResult result;
             if (!updateDialogData)
             {
@@ -466,10 +466,10 @@ namespace DortaRo.Elements.Pages
                 InitCrossectionC(bouProps);
                 Highlight(bouProps);
  
-                bool isActive = bouProps.IsManuel(ComponentManuelFlags.ManuelGeom);
+                bool isActive = bouProps.IsManuel(ComponentManuelFlags.geometrical);
                 boxManuelProcessing.Enabled = isActive;
                 btDeleteEdits.Enabled = isActive;
-                result = UpdateDialogDataResult.Success;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -488,7 +488,7 @@ namespace DortaRo.Elements.Pages
                     Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 }
 
-                result = UpdateDialogDataResult.Update;
+                result = UpdateDialogDataResult.DataValidated;
             }
             updatingDialogData = false;
             return result;

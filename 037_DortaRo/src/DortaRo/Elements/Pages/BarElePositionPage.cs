@@ -44,7 +44,7 @@ namespace DortaRo.Elements.Pages
       }
       else
       {
-        InitializeComponent();
+        InitializeChildControls();
       }
     }
 
@@ -161,10 +161,10 @@ namespace DortaRo.Elements.Pages
       // Re-entrancy guard, because setting CheckedIndex or Value here can raise change events that
       // call back in.
       if(updatingDialogData)
-        return UpdateDialogDataResult.NotUpdated;
+        return UpdateDialogDataResult.NoOperation;
       if(!(Data is BarNcBaseProperties))
-        return UpdateDialogDataResult.Failed;
-      UpdateDialogDataResult result = UpdateDialogDataResult.Updated;
+        return UpdateDialogDataResult.DataTypeInvalid;
+      UpdateDialogDataResult result = UpdateDialogDataResult.DataValidated;
       if(updateDialogData == false)
       {
         updatingDialogData = true;
@@ -183,9 +183,9 @@ namespace DortaRo.Elements.Pages
           ultraOptionSetEnd.CheckedIndex = (int)barEleTool.PlacePosEnd;
           ultraOptionSetHeight.CheckedIndex = (int)barEleTool.PlacePosHeight;
           if(Torvolio.CyCore.Application.ActiveViewMan is Torvolio.CyCore.ViewManTopView)
-            lblRefPlaneDist.Text = PageStrings.ResourceManager.GetString("strRefPlaneDistB");
+            lblRefPlaneDist.Text = Torvolio.PlugIns.RoofConsEx.ResourceHelper.GetString("strRefPlaneDistB");
           else
-           lblRefPlaneDist.Text = PageStrings.ResourceManager.GetString("strRefPlaneDistA");
+           lblRefPlaneDist.Text = Torvolio.PlugIns.RoofConsEx.ResourceHelper.GetString("strRefPlaneDistA");
 
           if(barEleTool.Referenceplane == null)
           {
@@ -217,9 +217,9 @@ namespace DortaRo.Elements.Pages
         }
         catch(Exception ex)
         {
-          Logging.Log(this, ex.StackTrace, LoggingType.Exception);
+          Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
         }
-        result = UpdateDialogDataResult.Updated;
+        result = UpdateDialogDataResult.DataValidated;
       }
       updatingDialogData = false;
       return result;

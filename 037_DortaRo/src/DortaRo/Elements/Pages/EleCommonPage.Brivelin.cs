@@ -28,15 +28,15 @@ namespace DortaRo.Elements.Pages
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
       if(updatingDialogData)
-        return UpdateDialogDataResult.NotUpdated;
+        return UpdateDialogDataResult.NoOperation;
       IBarNcBaseProperties nc = Data as IBarNcBaseProperties;
       if(nc == null)
-        return UpdateDialogDataResult.Failed;
+        return UpdateDialogDataResult.DataTypeInvalid;
       ComponentBaseProperties component = Data as ComponentBaseProperties;
       if(component == null)
-        return UpdateDialogDataResult.Failed;
+        return UpdateDialogDataResult.DataTypeInvalid;
       updatingDialogData = true;
-      UpdateDialogDataResult result = UpdateDialogDataResult.Updated;
+      UpdateDialogDataResult result = UpdateDialogDataResult.DataValidated;
       if(updateDialogData == false)
       {
         cbTerm.Text = nc.Name;
@@ -65,7 +65,7 @@ namespace DortaRo.Elements.Pages
           component.ManuelStatus = status;
         }
 
-        result = UpdateDialogDataResult.Updated;
+        result = UpdateDialogDataResult.DataValidated;
       }
       ChangeChkText();
       updatingDialogData = false;

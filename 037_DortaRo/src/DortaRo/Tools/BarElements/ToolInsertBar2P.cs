@@ -47,7 +47,7 @@ namespace DortaRo.Tools.BarElements
         {
             // Views are refreshed before the tool is popped, so transient previews drawn by this
             // tool are redrawn away.
-            UpdateAllViews(ViewUpdateReason.TransientOjectsChanged);
+            UpdateAllViews(ViewUpdateReason.ObjectManipulation);
             //cancel tool
             document.ToolStack.Pop(Tool.Result.Abort);
         }

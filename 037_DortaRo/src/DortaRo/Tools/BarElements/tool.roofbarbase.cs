@@ -89,9 +89,9 @@ namespace DortaRo.Tools.BarElements
             if (crease == null)
                 return null;
 
-            BaseNcBeamProperties beamProp = new BaseNcBeamProperties(new BaseNcBeamProperties(typeof(BeamRafter), eNcBeamTypes.raft, true), this.mBarProps.Bough);
+            BaseNcBeamProperties beamProp = new BaseNcBeamProperties(new BaseNcBeamProperties(typeof(BeamRafter), eNcBeamTypes.FreeTimber, true), this.mBarProps.Bough);
             beamProp.lenXEditable = lenXEditable;
-            beamProp.AxisPosture = eAxisPosture.WE;
+            beamProp.AxisPosture = eAxisPosture.eCenter;
 
             BeamRafter insertedRafter = new BeamRafter(crease.Document, barMatrix, rafterLine.Length, beamProp);
             if (insertedRafter != null)
@@ -142,7 +142,7 @@ namespace DortaRo.Tools.BarElements
 
             try
             {
-                isEnabled = this.Document.DisableAllViewMans(Torvolio.CyCore.ViewManEnableToggleFlags.hide);
+                isEnabled = this.Document.DisableAllViewMans(Torvolio.CyCore.ViewManEnableToggleFlags.AccumulateUpdates);
 
                 BarBaseElement insertedRafter = base.InsertBar(lenXEditable, propsExList) as BarBaseElement;
 

@@ -43,10 +43,10 @@ namespace Torvolio.PlugIns.RoofConsEx
 
         public static Bitmap LoadBitmap(string name, int size)
         {
-            // Reads the image by manifest name "Images." + name in the namespace of RoofConsEx,
+            // Reads the image by manifest name "Images." + name in the namespace of ResourceHelper,
             // not through imagesResources, and stretches it to a size by size square whatever its
             // aspect ratio.
-            return new Bitmap(new Bitmap(typeof(RoofConsEx), "Images." + name), size, size);
+            return new Bitmap(new Bitmap(typeof(ResourceHelper), "Images." + name), size, size);
         }
     }
 }

@@ -2119,6 +2119,15 @@ namespace Torvolio.CaltaRa.Elements
     }
 
     /// <summary>
+    /// Updates the tree of an ''root'' object without undo and update data (replace
+    /// initialisation, no events).
+    /// </summary>
+    public void UpdateTree()
+    {
+      UpdateTree(Document.UndoMode.None, null, false, true, false);
+    }
+
+    /// <summary>
     /// Updates the tree of an ''root'' object.
     /// </summary>
     /// <param name="undoMode">Undo modus.</param>

@@ -108,7 +108,7 @@ namespace DortaRo.Common.Tools.Roof
                         // Surface polygons are relative to the shape level, so they are lifted by
                         // its z.
                         var matrix = Matrix34.Translation(0.0, 0.0, tempRoofShape.GetLevelZ());
-                        foreach (IBaseObject child in tempRoofShape.FindChildren(typeof(BaseRoofSurface), recursive: true))
+                        foreach (IBaseObject child in tempRoofShape.FindChildren(typeof(BaseRoofSurface), searchUnderChildrens: true))
                         {
                             BaseRoofSurface surface = (BaseRoofSurface)child;
 

@@ -109,7 +109,7 @@ namespace DortaRo.Common.Tools.Roof
                         // Surface polygons are stored relative to the shape's level, so they are
                         // lifted by the level's z before drawing.
                         var matrix = Matrix34.Translation(0.0, 0.0, tempRoofShape.GetLevelZ());
-                        foreach (IBaseObject child in tempRoofShape.FindChildren(typeof(BaseRoofSurface), recursive: true))
+                        foreach (IBaseObject child in tempRoofShape.FindChildren(typeof(BaseRoofSurface), searchUnderChildrens: true))
                         {
                             BaseRoofSurface surface = (BaseRoofSurface)child;
 

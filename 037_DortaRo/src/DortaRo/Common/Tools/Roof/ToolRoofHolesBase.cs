@@ -8,7 +8,7 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyRoof;
 using Torvolio.PrilaZo;
 using Torvolio.PlugIns.RoofConsEx;
@@ -73,7 +73,7 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolRoofHolesBase(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.loop, ToolPolygon.PolyType.open)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
     {
       this.restrictToWorkingPlane = false;
       // Shared default opening properties are used when they exist. Otherwise fresh defaults are
@@ -92,7 +92,7 @@ namespace DortaRo.Common.Tools.Roof
         if (this.currRoofSurfaceEle != null)
         {
           Plane polygonPlane = this._CurrPoly.GetPolygonPlane();
-          this.Referenceplane = (IPlane3) new PlanePN(polygonPlane.Normal * polygonPlane.D, polygonPlane.Normal);
+          this.Referenceplane = new PlanePN(polygonPlane.Normal * polygonPlane.D, polygonPlane.Normal);
           this.ReferenceplaneMatrixInvers = this.referencePlane.CreateInverseMatrix();
           // The forward matrix is taken as the inverse of the inverse matrix, so the two always
           // match each other.
@@ -179,15 +179,15 @@ namespace DortaRo.Common.Tools.Roof
         properties2.ConturPolygon.Closed = true;
         // The contour is closed and, when clockwise in plan, reversed, so every opening is stored
         // counter-clockwise in XY.
-        if (new Poly2(properties2.ConturPolygon, AxisType.XY).Winding == Winding.CW)
+        if (new Poly2(properties2.ConturPolygon).Winding == WindingRule.CW)
         {
           properties2.ConturPolygon.Revert();
         }
         RoofOpening roofOpening = new RoofOpening(document, properties2);
         ((AECElement) roofOpening).Parent = (IAECElement) baseRoofCrease;
-        ((AECElement) roofOpening).InitDelegates(TreeMutationReason.add);
-        ((AECElement) baseRoofCrease).InitDelegates(TreeMutationReason.add);
-        ((AECElement) baseRoofCrease).InsertBough((AECElement) roofOpening, Document.UndoMode.addElement);
+        ((AECElement) roofOpening).InitDelegates(TreeMutationReason.Inserted);
+        ((AECElement) baseRoofCrease).InitDelegates(TreeMutationReason.Inserted);
+        ((AECElement) baseRoofCrease).InsertBough((AECElement) roofOpening, Document.UndoMode.CreateItem);
         return true;
       }
       catch (Exception ex)
@@ -221,16 +221,16 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofsInDifferentFoils(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
     {
-      this.flags = Tool.ToolFlags.autoTransferPoint;
+      this.flags = Tool.ToolFlags.DoneByEnter;
       this._cntMaxRoofs = cntMaxFaces;
       this.CreateRoofSurfaceBufferForAllFoils(true);
       if (cursor == null)
       {
         this.CursorLineColor = Color.Red;
         this.CursorLineWidth = 2;
-        CursorSelectRoofsInDifferentFoils selectRoofsInDifferentFoils = new CursorSelectRoofsInDifferentFoils((ITool3dUniversal) this);
+        CursorSelectRoofsInDifferentFoils selectRoofsInDifferentFoils = new CursorSelectRoofsInDifferentFoils(this);
         this.cursor = (Cursor) selectRoofsInDifferentFoils;
       }
     }
@@ -282,16 +282,16 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofs(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
     {
-      this.flags = Tool.ToolFlags.autoTransferPoint;
+      this.flags = Tool.ToolFlags.DoneByEnter;
       this._cntMaxRoofs = cntMaxFaces;
       this.CreateRoofSufaceBuffer(true);
       if (cursor == null)
       {
         this.CursorLineColor = Color.Red;
         this.CursorLineWidth = 2;
-        CursorSelectRoof cursorSelectRoof = new CursorSelectRoof((ITool3dUniversal) this);
+        CursorSelectRoof cursorSelectRoof = new CursorSelectRoof(this);
         this.cursor = (Cursor) cursorSelectRoof;
       }
     }
@@ -343,16 +343,16 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofSurfaces(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
     {
-      this.flags = Tool.ToolFlags.autoTransferPoint;
+      this.flags = Tool.ToolFlags.DoneByEnter;
       this._cntMaxFaces = cntMaxFaces;
       this.CreateRoofSufaceBuffer(true);
       if (cursor == null)
       {
         this.CursorLineColor = Color.Red;
         this.CursorLineWidth = 2;
-        Cursor3dUniversal cursor3dUniversal = new Cursor3dUniversal((ITool3dUniversal) this);
+        Cursor3dUniversal cursor3dUniversal = new Cursor3dUniversal(this);
         if (cntMaxFaces != 1)
         {
           // 99999 (COMPLETE_ROOF) highlights the whole roof under the cursor. Every other count
@@ -433,16 +433,16 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolRoofVerge(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
     {
-      this.flags = Tool.ToolFlags.autoTransferPoint;
+      this.flags = Tool.ToolFlags.DoneByEnter;
       this._roofDraggProperties = (RoofDraggMainProperties) Application.BaseProps.FindBaseProperties(typeof (RoofDraggMainProperties), 0);
       if (this._roofDraggProperties == null)
       {
         this._roofDraggProperties = new RoofDraggMainProperties();
       }
       this.CreateRoofSufaceBuffer(true);
-      CursorRoofVerge cursorRoofVerge = new CursorRoofVerge((ITool3dUniversal) this);
+      CursorRoofVerge cursorRoofVerge = new CursorRoofVerge(this);
       this.cursor = (Cursor) cursorRoofVerge;
       this.CursorLineColor = Color.Red;
       // The flags are set to 0 first and then assigned, so only surface picking is active and no
@@ -454,7 +454,7 @@ namespace DortaRo.Common.Tools.Roof
 
     public override void Menu_CancelClick(object sender, EventArgs e)
     {
-      this.UpdateAllViews(ViewUpdateReason.tool);
+      this.UpdateAllViews(ViewUpdateReason.InvalidateView);
       // Cancelling pops the tool with an error result, so the caller creates nothing.
       this.document.ToolStack.Pop(Result.Abort);
     }

@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 		private bool TrussFlagSet(BeamDivideProperties rbd)
 		{
 			return FlagSet.AnyFlagsSet(rbd.ManuelStatus,
-				(int)ComponentManuelFlags.ManuelDivide_Truss);
+				(int)ComponentManuelFlags.geometrical);
 		}
 
 		/// <summary>
@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				// them straight back.
 				if (updatingDialogData)
 				{
-					return UpdateDialogDataResult.None;
+					return UpdateDialogDataResult.NoOperation;
 				}
 
 				updatingDialogData = true;
@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				UpdateDialogDataResult result;
 				if (!updateDialogData)
 				{
-					result                              = UpdateDialogDataResult.SetControls;
+					result                              = UpdateDialogDataResult.DialogUpdated;
 					numDist1.Value                      = def.mStartPos;
 					numDist2.Value                      = def.mEndPos;
 					numFieldWidth.Value                 = def.Fieldbroad;
@@ -136,13 +136,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 						// Radio index order Pa, Pe, Pm must match the write switch further down.
 						switch (defx.mSetParts)
 						{
-							case eParts.Pa:
+							case eParts.Start:
 								radioDividePoint.CheckedIndex = 0;
 								break;
-							case eParts.Pe:
+							case eParts.End:
 								radioDividePoint.CheckedIndex = 1;
 								break;
-							case eParts.Pm:
+							case eParts.Middle:
 								radioDividePoint.CheckedIndex = 2;
 								break;
 						}
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				}
 				else
 				{
-					result = UpdateDialogDataResult.GetControls;
+					result = UpdateDialogDataResult.DataValidated;
 					if (!chkManuelDivide.Checked)
 					{
 						rbd.SetManuelFlag(ComponentManuelFlags.ManuelDivide_NotFloor);
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 
 					if (chkManuelEleOverride.Checked)
 					{
-						rbd.ManuelStatus |= (int)ComponentManuelFlags.ManuelDivide_Truss;
+						rbd.ManuelStatus |= (int)ComponentManuelFlags.geometrical;
 					}
 					else
 					{
@@ -190,13 +190,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 						switch (radioDividePoint.CheckedIndex)
 						{
 							case 0:
-								defx.mSetParts = eParts.Pa;
+								defx.mSetParts = eParts.Start;
 								break;
 							case 1:
-								defx.mSetParts = eParts.Pe;
+								defx.mSetParts = eParts.End;
 								break;
 							case 2:
-								defx.mSetParts = eParts.Pm;
+								defx.mSetParts = eParts.Middle;
 								break;
 						}
 
@@ -228,7 +228,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 			}
 			catch
 			{
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			}
 		}
 
@@ -272,10 +272,10 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				switch (tabindex)
 				{
 					case 0:
-						res = rbd.ChangeDividerType(eDivideType.Invariable);
+						res = rbd.ChangeDividerType(eDivideType.between_invariable);
 						break;
 					case 1:
-						res = rbd.ChangeDividerType(eDivideType.VarFree);
+						res = rbd.ChangeDividerType(eDivideType.between_variable);
 						break;
 				}
 
@@ -299,7 +299,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 			// of its own.
 			if (multiTool != null)
 			{
-				multiTool.Document.ToolStack.Pop(Torvolio.CyCore.Tools.Tool.Result.CancelSilent);
+				multiTool.Document.ToolStack.Pop(Torvolio.CyCore.Tools.Tool.Result.Abort);
 			}
 
 			base.OnFinishedDialogPage(sender, e);
@@ -325,7 +325,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 					return;
 				}
 
-				multiTool = new ToolDivideBase(rba.Document, rba.Foil);
+				multiTool = new ToolDivideBase(rba.Document, rba.Foil, null, null, Torvolio.CyCore.Tools.Tool.ExclusiveMode.Exclusive);
 				if (!multiTool.CreateRunningData(rbd))
 				{
 					return;

@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
         public override void OnPageActivated(CyDialogPageContainer sender, CyPageSelectionEventArgs psea)
         {
             base.OnPageActivated(sender, psea);
-            ((CyDialogPage)this).UpdateDialogData(false);
+            this.UpdateDialogData(false);
         }
 
         /// <summary>
@@ -76,18 +76,18 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                 FenviVan.MelvaTix.IxreTia.Crease defaultCrease = roofShapeProperties.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
                 if (defaultCrease == null)
                 {
-                    return UpdateDialogDataResult.Error;
+                    return UpdateDialogDataResult.DataTypeInvalid;
                 }
                 FenviVan.MelvaTix.IxreTia.CorrugatedSheetCladdingData corrugatedSheetCladding = defaultCrease.CorrugatedSheetCladding;
                 if (corrugatedSheetCladding == null)
                 {
-                    return UpdateDialogDataResult.Error;
+                    return UpdateDialogDataResult.DataTypeInvalid;
                 }
                 // Re-entry guard: setting control values below raises change events that call back
                 // in here, and those calls return at once.
                 if (updatingDialogData)
                 {
-                    return UpdateDialogDataResult.Error;
+                    return UpdateDialogDataResult.DataTypeInvalid;
                 }
                 updatingDialogData = true;
                 UpdateDialogDataResult result;
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     this.numWidth.Value = (double)corrugatedSheetCladding.CntSegments * corrugatedSheetCladding.LedgeWidth;
                     this.numHightLedges.Value = corrugatedSheetCladding.LedgeHeight;
                     this.numWidthTop.Value = corrugatedSheetCladding.LedgeWidth;
-                    result = UpdateDialogDataResult.Load;
+                    result = UpdateDialogDataResult.DialogUpdated;
                 }
                 else
                 {
@@ -117,7 +117,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     // switches off trapezoid and standing seam and sets the roof type.
                     if (corrugatedSheetCladding.Create)
                     {
-                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.CORRUGATEDSHEET;
+                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.CorrugatedSheet;
                         if (trapezCladding != null)
                         {
                             trapezCladding.Create = false;
@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     {
                         if (standingSeamCladding == null || !standingSeamCladding.Create)
                         {
-                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.NONE;
+                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.Tile;
                         }
                     }
                     // Every crease gets the default crease's values, so per-edge settings are
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                             }
                         }
                     }
-                    result = UpdateDialogDataResult.Update;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
                 // The group follows the checkbox, so the profile fields can be edited only while
                 // this cladding is switched on.
@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             {
                 // Any exception reports Error. The guard flag is then left set, so later calls
                 // also return Error.
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
         }
 

@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
         public override void OnPageActivated(CyDialogPageContainer sender, CyPageSelectionEventArgs psea)
         {
             base.OnPageActivated(sender, psea);
-            ((CyDialogPage)this).UpdateDialogData(false);
+            this.UpdateDialogData(false);
         }
 
         /// <summary>
@@ -75,17 +75,17 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                 FenviVan.MelvaTix.IxreTia.Crease defaultCrease = roofShapeProperties.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
                 if (defaultCrease == null)
                 {
-                    return UpdateDialogDataResult.Error;
+                    return UpdateDialogDataResult.DataTypeInvalid;
                 }
                 FenviVan.MelvaTix.IxreTia.StandingSeamData standingSeamData = defaultCrease.StandingSeamCladding;
                 if (standingSeamData == null)
                 {
-                    return UpdateDialogDataResult.Error;
+                    return UpdateDialogDataResult.DataTypeInvalid;
                 }
                 // Re-entry guard against the change events raised while controls are being set.
                 if (updatingDialogData)
                 {
-                    return UpdateDialogDataResult.Error;
+                    return UpdateDialogDataResult.DataTypeInvalid;
                 }
                 updatingDialogData = true;
                 UpdateDialogDataResult result;
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     this.txtLettering.Text = standingSeamData.Name;
                     this.numHightLedges.Value = standingSeamData.LedgeHeight;
                     this.numSegmentWidth.Value = standingSeamData.SegmentWidth;
-                    result = UpdateDialogDataResult.Load;
+                    result = UpdateDialogDataResult.DialogUpdated;
                 }
                 else
                 {
@@ -117,13 +117,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                         {
                             corrugatedSheetCladding.Create = false;
                         }
-                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.STANDINGSEAM;
+                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.StandingSeam;
                     }
                     else if (trapezCladding == null || !trapezCladding.Create)
                     {
                         if (corrugatedSheetCladding == null || !corrugatedSheetCladding.Create)
                         {
-                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.NONE;
+                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.Tile;
                         }
                     }
                     // The values of the default crease overwrite those of every crease on every
@@ -139,7 +139,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                             }
                         }
                     }
-                    result = UpdateDialogDataResult.Update;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
                 // Unlike the corrugated page, Enabled is assigned on every call, not only when it
                 // changes.
@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             catch
             {
                 // On an exception the guard flag stays set, so later calls keep returning Error.
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
         }
         private void Input_Load(object sender, EventArgs e)

@@ -71,13 +71,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             {
                 var data = Data as FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties;
                 var crease = data.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
-                if (crease == null) return UpdateDialogDataResult.NoChange;
+                if (crease == null) return UpdateDialogDataResult.NoOperation;
 
                 var props = crease.TrapezCladding;
-                if (props == null) return UpdateDialogDataResult.NoChange;
+                if (props == null) return UpdateDialogDataResult.NoOperation;
                 // Guards against re-entry while controls are being filled, because setting a
                 // control value can raise events that call this method again.
-                if (updatingDialogData) return UpdateDialogDataResult.NoChange;
+                if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
                 updatingDialogData = true;
 
                 UpdateDialogDataResult res;
@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                         this.prvLineProps.LineProperties = new CyGUI.Drawing.LineProperties(props.LineProps);
                     else this.prvLineProps.LineProperties.CopyValuesFrom(props.LineProps);
 
-                    res = UpdateDialogDataResult.DialogData;
+                    res = UpdateDialogDataResult.DialogUpdated;
                 } else
                 {
                     var props2 = crease.CorrugatedSheetCladding;
@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     // corrugated and standing seam claddings of the default crease.
                     if (props.Create)
                     {
-                        data.CladdingProps.CladdingType = CyAEC.Elements.Roof.RoofCladdingType.Trapezprofil;
+                        data.CladdingProps.CladdingType = CyAEC.Elements.Roof.RoofCladdingType.Trapeze;
                         if (props2 != null) props2.Create = false;
                         if (props3 != null) props3.Create = false;
                     }
@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     if (this.prvLineProps.LineProperties != null)
                         props.LineProps.CopyValuesFrom(this.prvLineProps.LineProperties);
 
-                    res = UpdateDialogDataResult.UiData;
+                    res = UpdateDialogDataResult.DataValidated;
                 }
 
                 if (boxTrapezoidaleElement.Enabled != props.Create)
@@ -158,7 +158,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                 numWidthTop.MaxValue = numWidthLower.Value;
                 return res;
             }
-            catch { return UpdateDialogDataResult.NoChange; }
+            catch { return UpdateDialogDataResult.NoOperation; }
         }
 
         private void TrapezProfileCladdingPage_Load(object sender, EventArgs e)
@@ -244,7 +244,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numWidth.LabelWidth = 24;
             resource.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbWidth
             // 
@@ -285,7 +285,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numWidthLower.LabelWidth = 24;
             resource.ApplyResources(this.numWidthLower, "numWidthLower");
             this.numWidthLower.Name = "numWidthLower";
-            this.numWidthLower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
+            this.numWidthLower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // label3
             // 
@@ -305,7 +305,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numSegWidth.LabelWidth = 24;
             resource.ApplyResources(this.numSegWidth, "numSegWidth");
             this.numSegWidth.Name = "numSegWidth";
-            this.numSegWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
+            this.numSegWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbSegWidth
             // 
@@ -318,7 +318,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numWidthTop.LabelWidth = 24;
             resource.ApplyResources(this.numWidthTop, "numWidthTop");
             this.numWidthTop.Name = "numWidthTop";
-            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
+            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbLedgesWidthTop
             // 
@@ -331,7 +331,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numHightLedges.LabelWidth = 24;
             resource.ApplyResources(this.numHightLedges, "numHightLedges");
             this.numHightLedges.Name = "numHightLedges";
-            this.numHightLedges.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
+            this.numHightLedges.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lbHightLedges
             // 

@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
             { 
             }
             InitializeComponent();
-            Bitmap bmp = new Bitmap(typeof(RoofConsEx), "Images.HallPurlin.PurlinDist326x132.png");
+            Bitmap bmp = new Bitmap(typeof(Torvolio.PlugIns.RoofConsEx.ResourceHelper), "Images.HallPurlin.PurlinDist326x132.png");
             sketchStatic1.Image = bmp;
         }
 

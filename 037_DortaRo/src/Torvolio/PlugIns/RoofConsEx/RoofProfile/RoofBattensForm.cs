@@ -307,7 +307,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
         {
           // Parallel: the reference is where the line through eaves points 1 and 2 meets the
           // rafter line. Dashed lines connect that point to eaves point 1 and to the rafter start.
-          case eEavesType.Parallel:
+          case eEavesType.eParallel:
           {
             var eavesPoint = new Vector2(eavesPoly.Points[1]);
             var cutPoint = new Vector2();
@@ -336,7 +336,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
           }
           // Vertical measures from eaves point 1 and VerticalTop from eaves point 2. Both draw a
           // dashed guide down to the dimension and use text height 3.
-          case eEavesType.Vertical:
+          case eEavesType.eVertikal:
           {
             var eavesPoint = eavesPoly.Points[1];
             var lp = new LineProperties(0.1f, Color.Blue);
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
             AddMeasure(dimension, 3.0, 0.0);
             break;
           }
-          case eEavesType.VerticalTop:
+          case eEavesType.eVertikalTop:
           {
             var eavesPoint = eavesPoly.Points[2];
             var lp = new LineProperties(0.1f, Color.Blue);
@@ -824,10 +824,10 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
           // Items[0] of the option set stands for Outside and Items[1] for Inside. Any other
           // location leaves the option set as it is.
           switch (crease.Battens.FirstLathLocation) {
-            case eLathLocation.Outside:
+            case eLathLocation.eFlat:
               optFirstLathLocation.CheckedItem = optFirstLathLocation.Items[0];
               break;
-            case eLathLocation.Inside:
+            case eLathLocation.eOnEdge:
               optFirstLathLocation.CheckedItem = optFirstLathLocation.Items[1];
               break;
           }
@@ -855,9 +855,9 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
           crease.Battens.EavesType = (eEavesType)cboEavesType.SelectedIndex;
           // If neither item is checked, the stored FirstLathLocation stays unchanged.
           if (optFirstLathLocation.Items[0] == optFirstLathLocation.CheckedItem)
-            crease.Battens.FirstLathLocation = eLathLocation.Outside;
+            crease.Battens.FirstLathLocation = eLathLocation.eFlat;
           if (optFirstLathLocation.Items[1] == optFirstLathLocation.CheckedItem)
-            crease.Battens.FirstLathLocation = eLathLocation.Inside;
+            crease.Battens.FirstLathLocation = eLathLocation.eOnEdge;
           eavesBoard.WithCreateEavesBoard = chkEavesBoardWith.Checked;
           eavesBoard.Width = numEavesboardWidth.Value;
           eavesBoard.Height = numEavesbordHeight.Value;
@@ -944,7 +944,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
       // here.
       if (first) ResetSelectionDraw();
 
-      var props = new MeasureProperties(MeasureType.Length);
+      var props = new MeasureProperties(MeasureType.Single);
       props.TextProps.TextData.Height = (float)(factor * roughness);
       props.TextProps.TextData.Color = System.Drawing.Color.Red;
       props.GuideLength = 0.2 * roughness;

@@ -68,7 +68,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
                   roof.ShapeProps.TheRoofBuffer = (roof as AECElement).
                     CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 }
-                if (RoofBattensForm.gv(surface, roof.ShapeProps, indexSection, indexCrease)) {
+                if (RoofBattensForm.EditRoofBattens(surface, roof.ShapeProps, indexSection, indexCrease)) {
                   Crease cre = (roof.ShapeProps.RoofSections[indexSection].RoofCreases[indexCrease]) as Crease;
                   crease.CreaseProperties.Data.Battens.CopyValues(cre.Battens);
                   crease.CreaseProperties.Data.EavesBoard.CopyValues(cre.EavesBoard);
@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
                     CloneWithChildren(null, true, null, true) as BaseRoofShape;
                 }
                 DormerShapeProperties props = dormer.DormerProperties as DormerShapeProperties;
-                if (RoofBattensForm.gv(surface, props, indexSection, indexCrease)) {
+                if (RoofBattensForm.EditRoofBattens(surface, props, indexSection, indexCrease)) {
                   Crease cre = (props.RoofSections[indexSection].RoofCreases[indexCrease]) as Crease;
                   crease.CreaseProperties.Data.Battens.CopyValues(cre.Battens);
                   crease.CreaseProperties.Data.EavesBoard.CopyValues(cre.EavesBoard);
@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
               if (rootRoof != null) {
                 rootRoof.ShapeProps.TheRoofBuffer = null;
-                if (RoofBattensForm.gv(surf, rootRoof.ShapeProps, -1, 0)) {
+                if (RoofBattensForm.EditRoofBattens(surf, rootRoof.ShapeProps, -1, 0)) {
                   Crease cre = rootRoof.ShapeProps.DefaultSection.RoofCreases[0] as Crease;
                   foreach (IBaseObject tempObj in (rootRoof as AECElement).FindChildren(typeof(BaseRoofCrease), true)) {
                     BaseRoofCrease tempCrease = (BaseRoofCrease)tempObj;
@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
           baseObj.ShapeProps.ClearBuffer();
           baseObj.CopySectionPropertiesToTheRoofShapeStructure(baseObj.ShapeProps);
         }
-        roof.UpdateTree(Document.UndoMode.doNotAddUndoRedoEntries, null, false, true, false);
+        roof.UpdateTree(Document.UndoMode.None, null, false, true, false);
       }
       catch { }
       finally {

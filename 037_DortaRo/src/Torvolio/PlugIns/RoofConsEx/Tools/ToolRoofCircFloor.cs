@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
         BaseRoofShape roof = null;
         // A returned answer to this event means the extended plugin is present, so the extended
         // roof type is created.
-        AECEventArgs argsx = new AECEventArgs(null, eAECEventArgsDescription.CheckRoofConsExPlugin);
+        AECEventArgs argsx = new AECEventArgs(null, eAECEventArgsDescription.eCheckRoofeditorPlugInExist);
         AECEvents.FireOnInsertBaseObject(@"CreateAndInsertRoof.CheckRoofConsExPlugin", argsx);
         if (argsx.returnedData != null) {
           roof = new BaseRoofShapeEx(doc, story, poly3, props);
@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
             }
           }
           // The undo entry is added before the roof tree is inserted.
-          roof.AddUndoEntry(Document.UndoMode.addUndoRedoEntry, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.normalUndoEntry);
+          roof.AddUndoEntry(Document.UndoMode.CreateItem, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed);
           roof.InsertTreeToDocument(TreeArgs.defaultTreeArgs, foil, true);
         }
 
@@ -197,7 +197,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
         }
         return Result.Done;
       }
-      return Result.continueCall;
+      return Result.GoOn;
     }
     private BaseObjectCollList CreateTmpWalls(Poly3 poly) {
       BaseObjectCollList bColl = new BaseObjectCollList();
@@ -241,7 +241,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
         CyDialogDefaultsEventArgs args = new CyDialogDefaultsEventArgs();
         args.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-            CyConfigCategoryType.storyElementPropertiesDefaults, wallProperties)];
+            CyConfigCategoryType.DefaultDialogData, wallProperties)];
 
         wallProperties.ReadDefaults(args);
       }
@@ -256,7 +256,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
 
         CyDialogDefaultsEventArgs args = new CyDialogDefaultsEventArgs();
         args.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-            CyConfigCategoryType.storyElementPropertiesDefaults, layoutProperties)];
+            CyConfigCategoryType.DefaultDialogData, layoutProperties)];
 
         layoutProperties.ReadDefaults(args);
       }

@@ -76,15 +76,15 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                     group = new BaseRoofMergeGroup(this.Document, roof1.ParentStory);
                     newRoof1.ShapeProps.IsMergeGroupElement |= 1;
                     newRoof2.ShapeProps.IsMergeGroupElement |= 1;
-                    group.AddChildElement(newRoof1);
-                    group.AddChildElement(newRoof2);
+                    group.AddChildElement(newRoof1, false);
+                    group.AddChildElement(newRoof2, false);
                     // Undo recording, removal and insertion happen only once the rebuild succeeds,
                     // so a failure leaves the original roofs untouched.
                     if (group.RebuildSurfaces(true, true))
                     {
                         this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
                         // Both originals share one undo entry, so a single undo restores them.
-                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
+                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
                         Document.DocUndoManager.AddElement(roof1);
                         Document.DocUndoManager.AddElement(roof2);
                         Document.DocUndoManager.CloseEntry();
@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                         // Group solid geometry is built after the windows are rebuilt, so their
                         // openings are already in place.
                         group.ConstructSolidGeometryEx(true);
-                        group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
+                        group.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Inserted);
 
                         group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                         AECManager.EnableClipping();
@@ -137,12 +137,12 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                             // The existing group is cloned, so group1 is only swapped out after a
                             // successful rebuild and can come back through undo.
                             group = group1.CloneWithChildren() as BaseRoofMergeGroup;
-                            group.AddChildElement(newRoof2);
+                            group.AddChildElement(newRoof2, false);
 
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
                                 Document.DocUndoManager.AddElement(group1);
                                 Document.DocUndoManager.AddElement(roof2);
                                 Document.DocUndoManager.CloseEntry();
@@ -151,7 +151,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group1.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
+                                group.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Inserted);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();
@@ -167,12 +167,12 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
 
                             // Mirror case: roof1 joins a clone of group2.
                             group = group2.CloneWithChildren() as BaseRoofMergeGroup;
-                            group.AddChildElement(newRoof1);
+                            group.AddChildElement(newRoof1, false);
 
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
                                 Document.DocUndoManager.AddElement(group2);
                                 Document.DocUndoManager.AddElement(roof1);
                                 Document.DocUndoManager.CloseEntry();
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group2.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
+                                group.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Inserted);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();

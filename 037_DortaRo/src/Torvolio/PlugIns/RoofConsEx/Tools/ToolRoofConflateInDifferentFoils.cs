@@ -77,8 +77,8 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                     group = new BaseRoofMergeGroup(this.Document, roof1.ParentStory);
                     newRoof1.ShapeProps.IsMergeGroupElement |= 1;
                     newRoof2.ShapeProps.IsMergeGroupElement |= 1;
-                    group.AddChildElement(newRoof1);
-                    group.AddChildElement(newRoof2);
+                    group.AddChildElement(newRoof1, false);
+                    group.AddChildElement(newRoof2, false);
                     // Undo is recorded, originals removed and the group inserted only after the
                     // surfaces rebuild; this keeps a failed merge from leaving half-removed roofs.
                     if (group.RebuildSurfaces(true, true))
@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                         this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
                         // The originals go into one undo entry before they leave the document, so
                         // undo can restore both together.
-                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
+                        Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
                         Document.DocUndoManager.AddElement(roof1);
                         Document.DocUndoManager.AddElement(roof2);
                         Document.DocUndoManager.CloseEntry();
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                         roof2.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                         group.ConstructSolidGeometryEx(true);
-                        group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
+                        group.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Inserted);
 
                         // The group goes into this tool's foil, so the merged roof can end up on a
                         // different layer than either source roof.
@@ -124,12 +124,12 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                             // The existing group is cloned rather than edited, so group1 stays
                             // intact until the rebuild succeeds and can be restored by undo.
                             group = group1.CloneWithChildren() as BaseRoofMergeGroup;
-                            group.AddChildElement(newRoof2);
+                            group.AddChildElement(newRoof2, false);
 
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
                                 Document.DocUndoManager.AddElement(group1);
                                 Document.DocUndoManager.AddElement(roof2);
                                 Document.DocUndoManager.CloseEntry();
@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group1.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
+                                group.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Inserted);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();
@@ -157,12 +157,12 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                             // Mirror of the group1 case with the roles swapped: roof1 joins a
                             // clone of group2.
                             group = group2.CloneWithChildren() as BaseRoofMergeGroup;
-                            group.AddChildElement(newRoof1);
+                            group.AddChildElement(newRoof1, false);
 
                             if (group.RebuildSurfaces(true, true))
                             {
                                 this.undoText = ResourceHelper.GetString("strAddRoofToConflateGroup"); ;
-                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
+                                Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoText);
                                 Document.DocUndoManager.AddElement(group2);
                                 Document.DocUndoManager.AddElement(roof1);
                                 Document.DocUndoManager.CloseEntry();
@@ -171,7 +171,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools
                                 group2.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                                 group.ConstructSolidGeometryEx(true);
-                                group.AddUndoEntry(Document.UndoMode.AddElement, UndoManager.UndoType.Normal);
+                                group.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Inserted);
 
                                 group.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                                 AECManager.EnableClipping();

@@ -204,9 +204,9 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
           BorderColor = Color.FromArgb(120, 0, 0, 0);
         }
 
-        LineProperties lp = new LineProperties(LineStyle.Dash, BorderWidth, BorderColor);
-        HatchFillProperties hp = new HatchFillProperties(FillStyle.FillWithSolidColor, col);
-        vPreView.AddPoly(poly, drawingPriority, Filled2DType.PolygonWithBorder, lp, hp);
+        LineProperties lp = new LineProperties(LineStyle.DinLineStyle, BorderWidth, BorderColor);
+        HatchFillProperties hp = new HatchFillProperties(FillStyle.Solid, col);
+        vPreView.AddPoly(poly, drawingPriority, Filled2DType.Poly, lp, hp);
       }
       catch (Exception e1)
       {
@@ -218,7 +218,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
     {
       try
       {
-        LineProperties lp = new LineProperties(LineStyle.Dash, width, col);
+        LineProperties lp = new LineProperties(LineStyle.DinLineStyle, width, col);
         // First set the pen style to dashdotted to avoid LineProperties invalid guard
         // when changing pen width to default one!
         lp.PenStyle = PenStyle.DashDot;
@@ -499,8 +499,8 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
       // The tags are cleared so that the drawn ridge strap carries no object reference.
       ridgePoly.Points[0].Tag = null;
       ridgePoly.Points[1].Tag = null;
-      if (secL.RidgeStraps.Location == eTiePieceLocation.BeforePurlin ||
-        secL.RidgeStraps.Location == eTiePieceLocation.InterIfFound)
+      if (secL.RidgeStraps.Location == eTiePieceLocation.eBelow ||
+        secL.RidgeStraps.Location == eTiePieceLocation.eBetween)
       {
         TemplatePurlin ridgePurlin = null;
         Poly2Ex ridgePurlinPoly = null;
@@ -592,8 +592,8 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         tpPoly = tp.CreateTiePiecePoly(sec.MirrorPosition, sec.Mirroring,
           tpDrillHoles, rafDrillHoles, purlinHoles);
 
-        if (tp.Location == eTiePieceLocation.BeforePurlin ||
-          tp.Location == eTiePieceLocation.InterIfFound &&
+        if (tp.Location == eTiePieceLocation.eBelow ||
+          tp.Location == eTiePieceLocation.eBetween &&
           tp.PurlinIndex > -1)
         {
           TemplatePurlin purlin = null;
@@ -684,7 +684,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
 
       if (sec.Edge.CreateProjectionEdge && 
         sec.InferiorPurlin.LocationType == 
-        ePurlinLocationType.CrossToSurface)
+        ePurlinLocationType.eRotatedLocal)
       {
         Poly2 poe = new Poly2();
         Poly2 le1 = new Poly2();
@@ -804,7 +804,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         {
           if (creaseInd == 0 && indexCounter == 0)
           {
-            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.InnerBurr)
+            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.eTopSide)
             {
               DrawInferiorPurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -813,7 +813,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
           }
           else
           {
-            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.InnerBurr)
+            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.eTopSide)
             {
               DrawCentrePurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -834,7 +834,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         {
           if (creaseInd == 0 && indexCounter == 0)
           {
-            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.InnerChalk)
+            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.eDoubleSide)
             {
               DrawInferiorPurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -843,7 +843,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
           }
           else
           {
-            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.InnerChalk)
+            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.eDoubleSide)
             {
               DrawCentrePurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -954,7 +954,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
     /// </summary>
     private void mDrawEavesCap(Section sec, bool transparent)
     {
-      Crease rafter = sec.EavesCapCrease as Crease;
+      EavesCap rafter = sec.EavesCapCrease as EavesCap;
       if (!rafter.CreateEavesCap)
         return;
 
@@ -1015,14 +1015,14 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
 
         Poly2 wallPoly = new Poly2();
 
-        if (insPurlinType == ePurlinLocationType.VerticalToGround)
+        if (insPurlinType == ePurlinLocationType.eVertical)
         {
           wallPoly.Points.Add(new Vector2(0.0, 0.0));
           wallPoly.Points.Add(new Vector2(0.0, wallHeight));
           wallPoly.Points.Add(new Vector2(wallWidth, wallHeight));
           wallPoly.Points.Add(new Vector2(wallWidth, 0.0));
         }
-        else if (insPurlinType == ePurlinLocationType.CrossToSurface)
+        else if (insPurlinType == ePurlinLocationType.eRotatedLocal)
         {
           double RafterGangNaToAngle = rAngleX1;
           
@@ -1112,7 +1112,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
       // Single & is used, so calcTransparency and the burr-type check are both evaluated without
       // short-circuit. Only a right burr on the left section is drawn here. The mirrored section
       // draws a left burr below.
-      if (sec.RidgePurlin.BurrType == ePurlinBurrType.RightBurr & calcTransparency
+      if (sec.RidgePurlin.BurrType == ePurlinBurrType.eTopSide & calcTransparency
         & !sec.Mirroring && sec.OppoSection != null)
         mDrawRidgePurlin(sec, Color.Orange, measuerUsingTransparency);
 
@@ -1138,7 +1138,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
       }
       mDrawProjectionEdges(sec, measuerUsingTransparency);
 
-      if (sec.Mirroring && sec.OppoSection != null && sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.LeftBurr & calcTransparency)
+      if (sec.Mirroring && sec.OppoSection != null && sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.eTopSide & calcTransparency)
         mDrawRidgePurlin(sec.OppoSection, Color.Orange, measuerUsingTransparency);
 
       if (calcTransparency && !sec.Mirroring) 
@@ -1552,7 +1552,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         {
           Crease cr = (vSectionLeft as Section).RoofCreases[0] as Crease;
           // Only a cheek crease of a dormer is cut against the parent roof.
-          if (cr.Typ == eCreaseTyp.Cheek)
+          if (cr.Typ == eCreaseTyp.Shed)
           {
             // Any earlier joint is dropped, so that a miss in the intersection leaves the cheek
             // unjointed.
@@ -1652,9 +1652,9 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
     {
       switch (secType)
       {
-        case eSectionType.Left:
+        case eSectionType.eLeft:
           return vSectionLeft;
-        case eSectionType.Right:
+        case eSectionType.eRight:
           return vSectionRight;
         default:
           return vSectionLeft;

@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
             // calls back here through DataChanged.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.AlreadyUpdating;
+                return UpdateDialogDataResult.NoOperation;
             }
             UpdateDialogDataResult result;
             
@@ -123,7 +123,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
                 // roofGradient
                 this.numRoofGradient.Value = this.props.DefaultCrease.Pitch;
 
-                result = UpdateDialogDataResult.Updated;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
                 // the new gradient.
                 this.props.DefaultSection.CalcCreases();
 
-                result = UpdateDialogDataResult.Applied;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             updatingDialogData = false;
@@ -330,7 +330,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
             this.numCountSegments.MinValue = 3;
             this.numCountSegments.Name = "numCountSegments";
             this.numCountSegments.Value = 6;
-            this.numCountSegments.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
+            this.numCountSegments.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
             this.numCountSegments.ValueChanged += new System.EventHandler(this.DataChanged);
             // 
             // lblDiameter
