@@ -948,6 +948,13 @@ namespace Torvolio.CyCore
 				}
 			}
 
+		public delegate void SelectedObjectsChangingEventHandler(Document sender, SelectionList selectionList);
+
+		/// <summary>
+		/// Raised before a selection change is applied; handlers may add objects to the list.
+		/// </summary>
+		public static event SelectedObjectsChangingEventHandler SelectedObjectsChanging;
+
 		#endregion DocumentEventHandler
 
 		#region MouseEventHandler
@@ -1857,6 +1864,7 @@ namespace Torvolio.CyCore
 		/// </summary>
 		public void SelectObjects(SelectionList selectionList, bool deselectCurrent)
 			{
+			Document.SelectedObjectsChanging?.Invoke(this, selectionList);
 			BaseObjectCollList deselectedObjectList = new BaseObjectCollList();
 			BaseObjectCollList selectedObjectList = new BaseObjectCollList();
 

@@ -788,6 +788,17 @@ namespace Torvolio.CyCore
                         }
                     }
 
+                    if (AddingAdditionalTasks != null)
+                    {
+                        ContextMenuStrip additionalTasks = new ContextMenuStrip();
+                        AddingAdditionalTasks(obj, additionalTasks);
+                        foreach (ToolStripItem task in additionalTasks.Items)
+                        {
+                            ToolStripItem clickedTask = task;
+                            contextMenu.MenuItems.Add(task.Text, (s, args) => clickedTask.PerformClick());
+                        }
+                    }
+
                     // An object may replace the default Properties entry with its own text and
                     // handler.
                     IDefaultTaskCustomizer autoTaskClickHandler = obj as IDefaultTaskCustomizer;
@@ -1070,6 +1081,12 @@ namespace Torvolio.CyCore
         /// Raised after the user changed which foils the view shows (the visibility dialog).
         /// </summary>
         public event EventHandler VisibleFoilsChanged;         
+
+        /// <summary>
+        /// Raised while the context menu of one selected object is built: the handlers add their
+        /// tasks for the object (sender) to the strip; they are appended to the menu as entries.
+        /// </summary>
+        public event Action<BaseObject, ContextMenuStrip> AddingAdditionalTasks;
 
         #endregion
 
@@ -1924,6 +1941,16 @@ namespace Torvolio.CyCore
             if (popup != null) item.Popup += popup;
             item.Enabled = enabled;
             menu.MenuItems.Add(Math.Min(Math.Max(index, 0), menu.MenuItems.Count), item);
+            return item;
+        }
+
+        /// <summary>
+        /// Adds an entry with the text and click handler to the context menu strip and returns it.
+        /// </summary>
+        public static ToolStripMenuItem ContextMenuAddItem(ContextMenuStrip menu, string text, EventHandler click)
+        {
+            ToolStripMenuItem item = new ToolStripMenuItem(text, null, click);
+            menu.Items.Add(item);
             return item;
         }
 

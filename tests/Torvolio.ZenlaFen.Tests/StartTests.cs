@@ -46,10 +46,15 @@ namespace Torvolio.ZenlaFen.Tests
         [Fact]
         public void TheMainWindowShowsANewDocumentInA2DView()
         {
+            OnUiThread(ShowMainWindow);
+        }
+
+        static void OnUiThread(ThreadStart start)
+        {
             Exception failure = null;
             Thread ui = new Thread(() =>
             {
-                try { ShowMainWindow(); }
+                try { start(); }
                 catch (Exception e) { failure = e; }
             });
             ui.SetApartmentState(ApartmentState.STA);
@@ -69,11 +74,8 @@ namespace Torvolio.ZenlaFen.Tests
             CyApp.Initialize();
             Torvolio.PrilaZo.Update.UpdateManager.Initialize();
             SplashScreen.ShowSplashScreen();
-            // The plug-ins (each tested with its own part) are left out: an empty plug-in folder, as the runner's
-            // folder holds none and a load error would stop the start at its message box.
-            string plugIns = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(plugIns);
-            CyApp.PlugInHost.CollectPlugIns(plugIns);
+            // The runner's folder is not the program's: the plug-ins of the program's folder are collected.
+            CyApp.PlugInHost.CollectPlugIns(Path.Combine(Path.GetDirectoryName(typeof(StartTests).Assembly.Location), "..", "..", "PlugIns"));
             CyApp.RegisterCoreBaseObjectTypes();
             CyApp.RegisterCoreBaseProperties();
             Torvolio.CyVisu.Public.SceneManager.StartupInitialize();
@@ -82,8 +84,17 @@ namespace Torvolio.ZenlaFen.Tests
             System.Windows.Forms.Application.EnableVisualStyles();
             using (MDIParent window = new MDIParent())
             {
+                // The first show reports plug-ins that failed to load and expired trials in modal boxes: OK them.
+                System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
+                user.Tick += (s, e) =>
+                {
+                    foreach (Form box in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToList())
+                        box.Controls.OfType<Button>().First(b => b.Text == "OK").PerformClick();
+                };
+                user.Start();
                 window.StartPosition = FormStartPosition.CenterScreen;
                 window.Show();
+                user.Stop();
                 System.Windows.Forms.Application.DoEvents();
                 Assert.Null(SplashScreen.SplashForm);
 
@@ -110,6 +121,17 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.True(view.Visible);
                 Assert.Same(CyApp.ActiveDocument, view.Document);
                 Assert.NotNull(view.ViewMap);
+
+                // Plug-ins that initialize put their categories in the window; a category shows its tools and the
+                // 2D graphics' Line tool starts in the new view.
+                UltraToolbar categories = toolbars.Toolbars["PlugIn"];
+                string[] names = categories.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption).ToArray();
+                Assert.Subset(new HashSet<string>(names), new HashSet<string> { "2D Graphics", "Stairs", "Terrain" });
+                window.InvokeToolClickEvent(categories.Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+                ToolBase line = toolbars.Toolbars["What"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Line");
+                Assert.Equal(Infragistics.Win.DefaultableBoolean.True, line.InstanceProps.Visible);
+                window.InvokeToolClickEvent(line.Key);
+                Assert.Equal("LineTool", CyApp.ActiveDocument.ToolStack.Peek().GetType().Name);
             }
         }
 

@@ -65,7 +65,7 @@ namespace Foundation
             storyName = bRoom.Story.Props.ObjectName;
             roomName = name;
             length = bRoom.GetLength( );
-            var result = bRoom.GetAreaResult(BRoom.AreaType.Net);
+            var result = bRoom.GetAreaResult(BRoom.AreaType.Din277NetAreaSum);
             area = 0;
 			if (result != null)
                 area = result.Area;
@@ -82,7 +82,7 @@ namespace Foundation
                 foreach (Solid itor in ceiling.Solids)
 					foreach (var plane in itor.FacesPolys())
 						if (plane.GetPolygonPlane().Normal.NearEqual(Vector3.unitZ.Inverted()))
-							ceilPoly = plane.Flatten();
+							ceilPoly = new Poly2Ex(plane);
 				// Contour 0 is taken as the outer boundary, so only contours from index 1 on are
 				// treated as openings.
 				if (ceilPoly != null && ceilPoly.ContourCount > 1)
@@ -94,7 +94,7 @@ namespace Foundation
 							if (ceilPoly.Contours[i].IsIntersecting(bRoom.Contour))
 								{
 								Line2List openings = new Line2List(ceilPoly.Contours[i].GetEdges());
-								Poly2List list = bRoom.Contour.CreateClippedLines(openings, true).CreatePolygons();
+								Poly2List list = bRoom.Contour.CreateClippedLines(openings, true).CreatePolygons(true, Util.WindingRule.None);
                                 roomArea -= list[0].Area; 
 								}
 				}
@@ -179,7 +179,7 @@ namespace Foundation
 				    detailInfo.FeatureList.Add(sName);
 				    detailInfo.FeatureList.Add(CreateUnitFromValue(length, UnitType.Length, AddUnit));
                     //Wall Height
-				    Poly3Ex plane = var.GetWallSegmentFacePoly(seg);
+				    Poly3Ex plane = var.GetWallSegmentFacePoly(seg, true, false);
 				    // The sentinel values keep Min and Max from throwing on an empty point list.
 				    double minZ = plane[0].Points.Cast<Vector3>().Select(k => k.z).Concat(new[] {double.MaxValue}).Min();
 				    // Despite the name, this holds the face height, the top z minus the bottom z.

@@ -120,7 +120,7 @@ namespace Foundation
 			// are skipped.
 			foreach (WallSide wallSide in foundation.WallSides)
 			{
-				if (wallSide.Location == WallFaceLocation.Outside || wallSide.Location == WallFaceLocation.Inside)
+				if (wallSide.Location == WallFaceLocation.Right || wallSide.Location == WallFaceLocation.Left)
 				{
 					if (wallSide.Segments.Count > 0)
 					{
@@ -151,7 +151,7 @@ namespace Foundation
 								// contributes its face area.
 								if (wallSegment.Reference is BRoom)
 								{
-									Poly3Ex facePoly = foundation.GetWallSegmentFacePoly(wallSegment, true);
+									Poly3Ex facePoly = foundation.GetWallSegmentFacePoly(wallSegment, true, false);
 									if (facePoly != null)
 									{
 										wallSideArea += facePoly.Area;
@@ -166,7 +166,7 @@ namespace Foundation
 								}
 								else
 								{
-									Poly3Ex facePoly = foundation.GetWallSegmentFacePoly(wallSegment, false);
+									Poly3Ex facePoly = foundation.GetWallSegmentFacePoly(wallSegment, false, false);
 									if (facePoly != null)
 										wallSideArea += facePoly.Area;
 								}
@@ -176,13 +176,13 @@ namespace Foundation
 						{
 							foreach (WallSegment wallSegment in wallSide.Segments)
 							{
-								Poly3Ex facePoly = foundation.GetWallSegmentFacePoly(wallSegment, false);
+								Poly3Ex facePoly = foundation.GetWallSegmentFacePoly(wallSegment, false, false);
 								if (facePoly != null)
 									wallSideArea += facePoly.Area;
 							}
 						}
 
-						string s = wallSide.Location == WallFaceLocation.Outside ? ResourceHelper.GetString("strSideRight")
+						string s = wallSide.Location == WallFaceLocation.Right ? ResourceHelper.GetString("strSideRight")
 							: ResourceHelper.GetString("strSideLeft");
 						AppendElementInfo("", s + " " + CreateUnitFromValue(wallSideWidth, UnitType.Length, AddUnit));
 						// Openings are summed over all window and window-construction children of

@@ -106,7 +106,7 @@ namespace Foundation
             foreach (WallSide wallSide in wall.WallSides)
             {
                 //Nur wenn es sich um Außenwände handelt, die inneren Flächen werden hier nicht berücksichtigt
-                if (!(wallSide.Location == WallFaceLocation.Outside || wallSide.Location == WallFaceLocation.InsideLastSegment))
+                if (!(wallSide.Location == WallFaceLocation.Right || wallSide.Location == WallFaceLocation.Left))
                     continue;   //innere Wände nicht berücksichtigen
                 if (wallSide.Segments.Count > 0)
                 {
@@ -143,7 +143,7 @@ namespace Foundation
 
                             if (room != null)
                             {
-                                Poly3Ex wdPly = wall.GetWallSegmentFacePoly(segment, true);
+                                Poly3Ex wdPly = wall.GetWallSegmentFacePoly(segment, true, false);
                                 if (wdPly != null)
                                 {
                                     area += wdPly.Area;
@@ -159,7 +159,7 @@ namespace Foundation
                             }
                             else
                             {
-                                Poly3Ex wdPly = wall.GetWallSegmentFacePoly(segment, false);
+                                Poly3Ex wdPly = wall.GetWallSegmentFacePoly(segment, false, false);
                                 if (wdPly != null)
                                 {
                                     area += wdPly.Area;
@@ -171,7 +171,7 @@ namespace Foundation
                     {
                         foreach (var segment in wallSide.Segments)
                         {
-                            Poly3Ex wdPly = wall.GetWallSegmentFacePoly(segment, false);
+                            Poly3Ex wdPly = wall.GetWallSegmentFacePoly(segment, false, false);
                             if (wdPly != null)
                             {
                                 area += wdPly.Area;
@@ -180,7 +180,7 @@ namespace Foundation
                     }
 
                     //"Außen" oder "Innen" entsprechend eintragen
-                    var sideName = wallSide.Location == WallFaceLocation.Outside ? ResourceHelper.GetString("strSideRight") : ResourceHelper.GetString("strSideLeft");
+                    var sideName = wallSide.Location == WallFaceLocation.Right ? ResourceHelper.GetString("strSideRight") : ResourceHelper.GetString("strSideLeft");
                     AppendElementInfo("", sideName + " " + CreateUnitFromValue(length, UnitType.Length, AddUnit));
 
                     // Netto Wandfläche - Fensterfläche

@@ -425,7 +425,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     new NcMovementTranslation(new Vector3(0.0, 0.0, (double)roof.GetLevelZ())));
                 // Adjacent valley edges get the same node, which keeps the primary pass from
                 // building extra boards on them.
-                Vector3List vectors = BeamValleyBoard.FindAdjacentValleyEdges(edge, RoofSurface.RoofSurface);
+                Vector3List vectors = BeamValleyBoard.arr(edge, RoofSurface.RoofSurface);
 				if (vectors != null)
 				{
 					for (int index = 0; index < vectors.Count; index++)
@@ -455,7 +455,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 if (joistEndData.existTrimmerEle != null)
                 {
                     BeamTrimmerJoint beamTrimmerJoin = joistEndData.existTrimmerEle;
-                    beamTrimmerJoin.CalculateDepth(joistEndData.ParentAECElement);
+                    beamTrimmerJoin.AssignReferenceToReplacement(joistEndData.ParentAECElement);
                     NcTree ncTree = new NcTree();
                     beamTrimmerJoin.Bough = ncTree.Root.InsertBough(joistEndData.ncNode);
                     beamTrimmerJoin.ConstructSolidGeometry();
@@ -463,11 +463,11 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
                 else
                 {
-                    BaseNcBeamProperties BNBP = new BaseNcBeamProperties(BeamTrimmerJoint.FindLocationForName(aECElement, joistEndData.location), joistEndData.ncNode);
+                    BaseNcBeamProperties BNBP = new BaseNcBeamProperties(BeamTrimmerJoint.GetBaseCreationNcBeamProperties(aECElement, joistEndData.location), joistEndData.ncNode);
                     BeamTrimmerJoint BTJ = new BeamTrimmerJoint(aECElement.Document, BNBP);
                     BTJ.Document = aECElement.Document;
                     BTJ.ConstructSolidGeometry();
-                    BTJ.CalculateDepth(joistEndData.ParentAECElement);
+                    BTJ.AssignReferenceToReplacement(joistEndData.ParentAECElement);
                     aECElement.AddChildElement(BTJ, false);
                 }
             }
@@ -485,18 +485,18 @@ namespace FenviVan.MelvaTix.IxreTia
                 if (index < trimmerBoardList.Count)
                 {
                     BeamTrimmerJoint trimmer = trimmerBoardList[index] as BeamTrimmerJoint;
-                    trimmer.CalculateDepth(joistEndData.ParentAECElement);
+                    trimmer.AssignReferenceToReplacement(joistEndData.ParentAECElement);
                     NcTree ncTree = new NcTree();
                     trimmer.Bough = ncTree.Root.InsertBough(joistEndData.ncNode);
                     trimmer.ConstructSolidGeometry();
                 }
                 else
                 {
-                    BaseNcBeamProperties beamNodeProps = new BaseNcBeamProperties(BeamTrimmerJoint.FindLocationForName(aECElement, joistEndData.location), joistEndData.ncNode);
+                    BaseNcBeamProperties beamNodeProps = new BaseNcBeamProperties(BeamTrimmerJoint.GetBaseCreationNcBeamProperties(aECElement, joistEndData.location), joistEndData.ncNode);
                     BeamTrimmerJoint trimmer = new BeamTrimmerJoint(aECElement.Document, beamNodeProps);
                     trimmer.Document = aECElement.Document;
                     trimmer.ConstructSolidGeometry();
-                    trimmer.CalculateDepth(joistEndData.ParentAECElement);
+                    trimmer.AssignReferenceToReplacement(joistEndData.ParentAECElement);
                     aECElement.AddChildElement(trimmer, false);
                 }
             }

@@ -338,7 +338,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             // Each returned ray carries an ncRafterJoint. A rafter is built from
                             // the joint's parent beam properties and node, then attached to the
                             // roof surface.
-                            foreach (RayXYZ rayXYZ in roofStaticalStructure.CalculateRafterJoints(baseRoofCrease, existingRafters, baseObjectCollList, redundancyLst).Rays)
+                            foreach (RayXYZ rayXYZ in roofStaticalStructure.TerminateBeams(baseRoofCrease, existingRafters, baseObjectCollList, redundancyLst).Rays)
                             {
                                 ab.RafterBeamInfo ncRafterJoint = rayXYZ.Tag as ab.RafterBeamInfo;
                                 BaseNcBeamProperties properties = new BaseNcBeamProperties(ncRafterJoint.parentBeam.BeamProperties, ncRafterJoint.ncNode);

@@ -552,7 +552,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 
                         // rays is filled by the call with the joint positions; the returned array
                         // holds the rafter pieces. Both are added as children of the new area.
-                        RayXYZArray myXYZArray = rss.CalculateRafterRays(roofCreaseParent, oldRafters, newRafters, rays);
+                        RayXYZArray myXYZArray = rss.TerminateBeams(roofCreaseParent, oldRafters, newRafters, rays);
 
                         foreach (RayXYZ ray in myXYZArray.Rays)
                         {

@@ -420,15 +420,15 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     NcNode node = null;
                     RoofStaticalStructure rss = new RoofStaticalStructure( bc.FindParent( typeof( BaseRoofShape ) ) as AECRoofElement );
 
-                    // Liste der zu schneidenden Elemente an 'CalcRafterGeometry' uebergeben.
+                    // Liste der zu schneidenden Elemente an 'TerminateBeams' uebergeben.
                     BaseObjectCollList objToCut = new BaseObjectCollList();
                     objToCut.Add( this );
-                    // The crease transformations are refreshed first, because CalcRafterGeometry
+                    // The crease transformations are refreshed first, because TerminateBeams
                     // works from them.
                     bc.UpdateCreaseMatrix();
                     bc.UpdateSurfaceLists();
 
-                    RayXYZArray rayArray = rss.CalcRafterGeometry( bc, objToCut );
+                    RayXYZArray rayArray = rss.TerminateBeams( bc, objToCut );
                     if( rayArray != null && rayArray.Rays.Count > 0 )
                     {
                         // Only the first result ray is used; its tag is expected to hold the

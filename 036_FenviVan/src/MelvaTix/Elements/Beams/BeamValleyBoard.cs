@@ -610,7 +610,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 }
                 CyRoofEdge cyRoofEdge = edge;
                 // An edge that already has a beam beneath it gets a message and no new board.
-                if (RoofStaticalStructure.bcq(cyRoofEdge) != null)
+                if (RoofStaticalStructure.GetPitchFacedEdge(cyRoofEdge) != null)
                 {
                     MessageBox.Show(ResourceHelper.GetString("strAlreadyBeamUnderEdge"), ResourceHelper.GetString("strInsertAngleValley"), MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     return;

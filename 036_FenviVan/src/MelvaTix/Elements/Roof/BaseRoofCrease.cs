@@ -936,7 +936,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         /// </summary>
         private void SetTiePieces(RayXYZArray rays, BaseObjectCollList trimmers)
         {
-            FenviVan.MelvaTix.IxreTia.RoofStaticalStructure.beh(this, rays, trimmers);
+            FenviVan.MelvaTix.IxreTia.RoofStaticalStructure.CreateTrimmerBeam(this, rays, trimmers);
         }
 
         #region accessor
@@ -967,14 +967,14 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
 
             var sc = new FenviVan.MelvaTix.IxreTia.RoofStaticalStructure(this.ParentRoofShape);
-            var manualRaylist = sc.lC(this, manualRafterBeamList);
+            var manualRaylist = sc.GetBeamDirectionRays(this, manualRafterBeamList);
 
             BaseObjectCollList baseRafterListOut = new BaseObjectCollList();
             foreach (RayXYZ manualRay in manualRaylist.Rays)
             {
                 if (manualRay.Tag != null)
                 {
-                    var newRay = sc.bcj(manualRay, manualRaylist, dTol);
+                    var newRay = sc.FindJointedAxisOnCrease(manualRay, manualRaylist, dTol);
                     if ((newRay != null) && (newRay.Tag != null) && RayXYZ.LineAboutLine(newRay, manualRay, dTol))  // found some manual there
                     {
                         var parent = manualRay.Tag as ab.RafterBeamInfo;
@@ -1021,7 +1021,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             var sc = new FenviVan.MelvaTix.IxreTia.RoofStaticalStructure(this.FindParent(typeof(BaseRoofShape)) as AECRoofElement);
             var trimmerRays = new RayXYZArray();
-            var rays = sc.bcz(this, rafterBeamList, manualRafterBeamList, newTrimmers , trimmerRays);
+            var rays = sc.CreateTerminatedAxes(this, rafterBeamList, manualRafterBeamList, newTrimmers , trimmerRays);
                         
             if (rays != null) this.MapRaysToRafters(rays, rafterBeamList);
             else rays = new RayXYZArray();

@@ -64,7 +64,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
       }
 
       public static NcNode GetNodeUnderEdge(Torvolio.CyRoof.CyRoofEdge edge) {
-         return FenviVan.MelvaTix.IxreTia.RoofStaticalStructure.bcq(edge);
+         return FenviVan.MelvaTix.IxreTia.RoofStaticalStructure.GetPitchFacedEdge(edge);
       }
    }
 }

@@ -159,24 +159,24 @@ namespace Torvolio.PlugIns.QuantitySurvey
 
 			//Add menu items
 			PlugInMenuEntry mainAreaMenu = new PlugInMenuEntry( this, Resources.Strings.strAreaCalculation, 
-				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, null, 0, null );
-			// The area menu is only enabled under the condition given by NoDocOrWorksessions.
-			mainAreaMenu.Activate = MenuEntryActivation.NoDocOrWorksessions;
+				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, null, 0, null );
+			// The area menu is always active.
+			mainAreaMenu.Activate = MenuEntryActivation.Active;
 
 			//Add sub menu items for area calculation
 			mainAreaMenu.SubEntries = new List<PlugInMenuEntry>();		
 			
 			// The numbers 1 to 3 give the order of the sub entries; the help entry uses 4.
 			PlugInMenuEntry floorAreaItem = new PlugInMenuEntry( this, Resources.Strings.strFloorAreas,
-				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, CreateTradeQuantitiesReport_Click, 1, null );
+				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, CreateTradeQuantitiesReport_Click, 1, null );
 			mainAreaMenu.SubEntries.Add( floorAreaItem );
 
 			PlugInMenuEntry wallAndCeilingAreaItem = new PlugInMenuEntry( this, Resources.Strings.strWallAndCeilingAreas,
-				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, CreateWallAndCeilingAreasReport_Click, 2, null );
+				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, CreateWallAndCeilingAreasReport_Click, 2, null );
 			mainAreaMenu.SubEntries.Add( wallAndCeilingAreaItem );
 
 			PlugInMenuEntry roofAreaItem = new PlugInMenuEntry(this, Resources.Strings.strRoofAreas,
-				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, CreateRoofAreasReport_Click, 3, null);
+				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, CreateRoofAreasReport_Click, 3, null);
 			mainAreaMenu.SubEntries.Add(roofAreaItem);
 
 			plugInHost.MenuAddEntry( mainAreaMenu );
@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			{
 				// add the menu entry:
 				PlugInMenuEntry mi = new PlugInMenuEntry( this, ResourceHelper.GetString("PlugInName"), 
-					MenuCategories.HelpInformation, SubMenuCategories.HelpPlugin, ShowHelp_Click,4, null );
+					MenuCategories.Help, SubMenuCategories.HelpPlugIn, ShowHelp_Click,4, null );
 				plugInHost.MenuAddEntry( mi );
 			}
 
@@ -548,10 +548,9 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			List<BaseWall> exteriorWallCollection = new List<BaseWall>();
 			foreach( BStory target in building.Stories )
 			{
-				// The search scope is given by BaseStoryAndLessStories, so a wall can be returned
-				// for more than one story and appear more than once in the result; the guid check
-				// in GetFacades filters out the repeats.
-				BaseObjectCollList wallCol = baseEnvironment.GetObjects( ObjectSearchScope.BaseStoryAndLessStories, target, typeof( BaseWall ) );
+				// The search scope is the given story; should a wall still appear more than once
+				// in the result, the guid check in GetFacades filters out the repeats.
+				BaseObjectCollList wallCol = baseEnvironment.GetObjects( ObjectSearchScope.GivenObject, target, typeof( BaseWall ) );
 				if( wallCol.Count <= 0 )
 					continue;
 

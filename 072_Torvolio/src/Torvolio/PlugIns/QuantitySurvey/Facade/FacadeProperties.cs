@@ -156,13 +156,13 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 				}
 				// Walls on the selected wall's own storey must also share a wall on an adjacent
 				// storey, not merely lie in the same plane.
-				var allWalls = environment.GetObjects(ObjectSearchScope.Building, baseWall.ParentStory, typeof(BaseWall)).OfType<BaseWall>();
+				var allWalls = environment.GetObjects(ObjectSearchScope.CurrentBuilding, baseWall.ParentStory, typeof(BaseWall)).OfType<BaseWall>();
 
 
 				foreach (var curWall in allWalls) {
 					if (baseWall.ObjectGuid != curWall.ObjectGuid) {
-						var plg1 = new Plane(baseWall.CenterLine, 2);
-						var plg2 = new Plane(curWall.CenterLine, 2);
+						var plg1 = new Plane(baseWall.CenterLine.p1, baseWall.CenterLine.p2, baseWall.CenterLine.p1 + Vector3.unitZ * 2);
+						var plg2 = new Plane(curWall.CenterLine.p1, curWall.CenterLine.p2, curWall.CenterLine.p1 + Vector3.unitZ * 2);
 						var plg2i = new Plane(plg2);
 						plg2i.Invert();
 						// The plane is compared both as is and inverted, so walls drawn in the
@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 			if (environment == null) {
 				return null;
 			}
-			BaseObjectCollList collection = environment.GetObjects(ObjectSearchScope.Building, ownerStory, typeof(BaseWall));
+			BaseObjectCollList collection = environment.GetObjects(ObjectSearchScope.CurrentBuilding, ownerStory, typeof(BaseWall));
 			if ((collection == null) || collection.Count == 0) {
 				return new List<BaseWall>();
 			}
@@ -230,8 +230,8 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 			var possibleConnections2 = new List<BaseWall>();
 
 			foreach (var possibleConnection in possibleConnections) {
-				var plg1 = new Plane(possibleConnection.CenterLine, 2);
-				var plg2 = new Plane(baseWall.CenterLine, 2);
+				var plg1 = new Plane(possibleConnection.CenterLine.p1, possibleConnection.CenterLine.p2, possibleConnection.CenterLine.p1 + Vector3.unitZ * 2);
+				var plg2 = new Plane(baseWall.CenterLine.p1, baseWall.CenterLine.p2, baseWall.CenterLine.p1 + Vector3.unitZ * 2);
 				var plg2i = new Plane(plg2);
 				plg2i.Invert();
 				if (plg1.EqualsEx(plg2, 0.001) || plg1.EqualsEx(plg2i, 0.001)) {
@@ -517,12 +517,12 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 							var nPoly = normPoly3[i];
 							for (var j = 0; j < nPoly.Contours.Count; j++) {
 								var v2Pgon = j == 0
-									? new V2DPolygon(new Poly2(nPoly.Contours[0], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.FromProperties,
+									? new V2DPolygon(new Poly2(nPoly.Contours[0], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.Solid,
 										QuantitySurvey.PrintSelection.FillColor), new Torvolio.CyGUI.Drawing.LineProperties(),
-										V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.DoubleClickable)
-									: new V2DPolygon(new Poly2(nPoly.Contours[j], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.FromProperties,
+										V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Selectable)
+									: new V2DPolygon(new Poly2(nPoly.Contours[j], Util.AxisType.Z), new HatchFillProperties(Torvolio.CyGUI.Drawing.FillStyle.Solid,
 										Color.White), new Torvolio.CyGUI.Drawing.LineProperties(),
-										V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.DoubleClickable);
+										V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Selectable);
 								facadeDisplayList.Add(new FrontViewDisplayItem(v2Pgon, false));
 							}
 						}

@@ -31,13 +31,13 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
         {
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.DataNotYetExchanged;
+                return UpdateDialogDataResult.NoOperation;
             }
             // Any data object that is not facade properties is refused before the re-entrancy flag
             // is set, so the flag is never left set by this path.
             if (!(this.Data is FacadeProperties))
             {
-                return UpdateDialogDataResult.DataUnusable;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             // No page fields are exchanged in either direction; the flag only brackets the result
             // choice.
@@ -45,11 +45,11 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
             UpdateDialogDataResult retVal;
             if (updateDialogData)
             {
-                retVal = UpdateDialogDataResult.DataSuccessfullyApplied;
+                retVal = UpdateDialogDataResult.DataValidated;
             }
             else
             {
-                retVal = UpdateDialogDataResult.DataSuccessfullyRetrieved;
+                retVal = UpdateDialogDataResult.DialogUpdated;
             }
             this.updatingDialogData = false;
             return retVal;

@@ -53,12 +53,10 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
             // 
             // fvFacade
             // 
-            this.fvFacade.ActiveFoil = null;
             this.fvFacade.BackColor = System.Drawing.Color.White;
             this.fvFacade.Document = null;
             resources.ApplyResources(this.fvFacade, "fvFacade");
             this.fvFacade.Name = "fvFacade";
-            this.fvFacade.ViewMap = null;
             this.fvFacade.ViewName = "FrontViewForm";
             // 
             // lblCalculatedFacadeArea

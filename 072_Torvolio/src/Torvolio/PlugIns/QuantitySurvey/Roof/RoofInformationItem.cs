@@ -41,11 +41,11 @@ namespace Torvolio.PlugIns.QuantitySurvey.Roof
             // worked out separately and do not use it.
             var res = element.GetAreaResult();
             RoofArea = res.Area;
-            LengthTraufe = GetLength(element, RoofLengthType.Traufe);
-            LengthFirst = GetLength(element, RoofLengthType.First);
-            LengthOrtgang = GetLength(element, RoofLengthType.Ortgang);
-            LengthGrat = GetLength(element, RoofLengthType.Grat);
-            LengthKehle = GetLength(element, RoofLengthType.Kehle);
+            LengthTraufe = GetLength(element, RoofLengthType.EavesLength);
+            LengthFirst = GetLength(element, RoofLengthType.RidgeLength);
+            LengthOrtgang = GetLength(element, RoofLengthType.VergeLength);
+            LengthGrat = GetLength(element, RoofLengthType.AngleLength);
+            LengthKehle = GetLength(element, RoofLengthType.ValleyLength);
             RoofBitmap = CreateRoofSurfaceBitamp(element);
         }
 
@@ -205,15 +205,15 @@ namespace Torvolio.PlugIns.QuantitySurvey.Roof
                     // paint over its fill.
                     if (j == 0)
                     {
-                        p = new V2DPolygon(new Poly2(pc[i].Contours[j], AxisType.XY),
-                            new HatchFillProperties(FillStyle.SolidFill, QuantitySurvey.PrintSelection.FillColor),
-                            new LineProperties(), V2DObjectBehaviorFlags.IsMoveable | V2DObjectBehaviorFlags.IsSelectable);
+                        p = new V2DPolygon(new Poly2(pc[i].Contours[j], Util.AxisType.XY),
+                            new HatchFillProperties(FillStyle.Solid, QuantitySurvey.PrintSelection.FillColor),
+                            new LineProperties(), V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.IsSelectable);
                     }
                     else
                     {
-                        p = new V2DPolygon(new Poly2(pc[i].Contours[j], AxisType.XY),
-                            new HatchFillProperties(FillStyle.SolidFill, Color.White),
-                            new LineProperties(), V2DObjectBehaviorFlags.IsMoveable | V2DObjectBehaviorFlags.IsSelectable);
+                        p = new V2DPolygon(new Poly2(pc[i].Contours[j], Util.AxisType.XY),
+                            new HatchFillProperties(FillStyle.Solid, Color.White),
+                            new LineProperties(), V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.IsSelectable);
                     }
 
                     // Every contour, outline and hole alike, becomes its own display item in
