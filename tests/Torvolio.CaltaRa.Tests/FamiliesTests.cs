@@ -24,7 +24,7 @@ namespace Torvolio.CaltaRa.Tests
     {
         /// <summary>A 5 m outer wall as the wall tool inserts it: its length, its four faces and its volume;
         /// a 1 x 1 wall hole inserted as the hole tool does leaves the length and cuts its own size out of
-        /// the outer face and its size times the thickness out of the volume.</summary>
+        /// the outer face and its size times the thickness out of the volume; each layer has its layout's material.</summary>
         [Fact]
         public void WallQuantitiesWithAnOpeningCutOut()
         {
@@ -34,7 +34,7 @@ namespace Torvolio.CaltaRa.Tests
             if (props.Count == 0)
             {
                 props.Add(new BaseWallProperties(typeof(BaseWall), (int)WallType.Outer, false));
-                props.Add(new BaseLayoutProperties(typeof(BaseWall), (int)WallType.Outer, false));
+                props.Add(new BaseLayoutProperties(typeof(BaseWall), (int)WallType.Outer, true));
             }
             BaseWallProperties wallProps = (BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties));
             if (wallProps.Materials.Count == 0)
@@ -45,6 +45,7 @@ namespace Torvolio.CaltaRa.Tests
             Assert.Equal(5, wall.Length, 6);
             Assert.Equal(2 * (5 + t) * h, wall.GetArea(WallAreaType.SurfaceArea), 6);
             Assert.Equal(5 * t * h, wall.GetVolume(), 6);
+            Assert.All(wall.LayoutProps.Layers.Cast<BaseLayer>(), l => Assert.False(string.IsNullOrEmpty(l.Material.Name)));
 
             // the hole polygon tool: a 1 x 1 outline centred on the origin, its centre at 2.5 m along the wall
             // and 1.5 m up (HoleToolUtil.CreateAndInsertHole)

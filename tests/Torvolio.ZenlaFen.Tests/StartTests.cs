@@ -89,12 +89,11 @@ namespace Torvolio.ZenlaFen.Tests
                 user.Tick += (s, e) =>
                 {
                     foreach (Form box in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToList())
-                        box.Controls.OfType<Button>().First(b => b.Text == "OK").PerformClick();
+                    { Console.Error.WriteLine("ZF3 box " + box.Text + ": " + string.Join("|", box.Controls.Cast<Control>().Select(c => c.Text))); box.Controls.OfType<Button>().First(b => b.Text == "OK").PerformClick(); }
                 };
                 user.Start();
                 window.StartPosition = FormStartPosition.CenterScreen;
                 window.Show();
-                user.Stop();
                 System.Windows.Forms.Application.DoEvents();
                 Assert.Null(SplashScreen.SplashForm);
 

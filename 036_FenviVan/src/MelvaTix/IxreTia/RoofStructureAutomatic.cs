@@ -896,7 +896,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					}
 				} else
 				{
-					((BaseRoofShape)roof).FinishFreeTimberWork (this);
+					((BaseRoofShape)roof).InsertTiePieces (this);
 				}
 				return;
 			}

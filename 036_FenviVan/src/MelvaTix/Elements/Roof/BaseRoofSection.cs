@@ -72,7 +72,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             // create structure creases
             section.CalcCreases();
-            section.CalcStructureCreases();
+            section.CalcHallPurlins();
 
             if (props != null)
             {

@@ -3179,7 +3179,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         internal void InsertTiePieces(RoofStaticalStructure staticalStructure)
         {
-            BaseObjectCollList tiePieces = RoofStaticalStructure.FindTiePieces(this, null);
+            BaseObjectCollList tiePieces = RoofStaticalStructure.GetListOfCreases(this, null);
             RayXYZArray axisList;
             RayXYZArray trimmerAxisList;
             if (tiePieces.Count > 0 && staticalStructure.TiePiecesCreateAxisArray(out axisList, out trimmerAxisList))
@@ -3824,7 +3824,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         foreach (IBaseObject iCrease in roofShape.FindChildren(typeof(BaseRoofCrease), true))
                         {
                             BaseRoofCrease crease = (BaseRoofCrease)iCrease;
-                            roofStatic.ChangeCreaseRafter(crease, axisList);
+                            roofStatic.BuildRafters(crease, axisList);
                         }
                         RayXYZArray axisListCreated;
                         RayXYZArray trimmerAxisList;

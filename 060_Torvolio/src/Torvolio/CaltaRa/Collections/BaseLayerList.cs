@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Collections
 				if (_data.IsUnique) { EnsureUnique(value, index); }
 
 				_data.Items[index] = value;
-				
+				Link(index, index + 1);
 			}
 		}
 
@@ -163,6 +163,7 @@ namespace Torvolio.CaltaRa.Collections
 		public void SetOwner(Elements.Layer.BaseLayoutProperties owner)
 		{
 			this.owner = owner;
+			Link(0, _data.Count);
 		}
 
 		/// <summary>
@@ -199,6 +200,7 @@ namespace Torvolio.CaltaRa.Collections
 			}
 			
 			_data.Items[incount] = value;
+			Link(incount, incount + 1);
 			
 			// Returns the index the value was stored at, then raises Count by one.
 			return _data.Count++;
@@ -367,6 +369,7 @@ namespace Torvolio.CaltaRa.Collections
 			}
 			_data.Items[index] = value;
 			_data.Count++;
+			Link(index, _data.Count);
 		}
 
 		void IList.Insert(int index, object value)
@@ -533,6 +536,19 @@ namespace Torvolio.CaltaRa.Collections
 
 			Array.Copy(itarray, 0, _data.Items, _data.Count, count);
 			_data.Count += count;
+			Link(_data.Count - count, _data.Count);
+		}
+
+		/// <summary>
+		/// A layout's list links its layers from..to-1 to the layout, each to the material at its
+		/// own index (the layout keeps materials[i] for layers[i]); a free list links nothing.
+		/// </summary>
+		private void Link(int from, int to)
+		{
+			for (int i = from; owner != null && i < to; i++)
+			{
+				if (_data.Items[i] != null) { _data.Items[i].LayoutProperties = owner; _data.Items[i].MaterialIndex = i; }
+			}
 		}
 
 		private void EnsureUnique()
