@@ -41,13 +41,13 @@ namespace Torvolio.PlugIns.RoofConstruction {
     public override ExportError Write(ExportMode exportMode) {
       TimberListData exportData = this.Props as TimberListData;
       if (exportData == null)
-        return ExportError.InvalidData;
+        return ExportError.NoData;
       // Builds the list before asking for the file, so data errors surface before any file is
       // created.
       this.genericExportList = GetTimberList(exportData);
-      if (exportMode == ExportMode.File)
+      if (exportMode == ExportMode.Printer)
         if (this.GetExportFile() == false)
-          return ExportError.CannotCreateFile;
+          return ExportError.UserAborted;
       return base.Write(exportMode);
     }
 

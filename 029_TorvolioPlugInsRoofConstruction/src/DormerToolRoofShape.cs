@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
               // Finished even when no section element was found; the dormer is then neither
               // inserted nor disposed.
-              return Tool.Result.Finished;
+              return Tool.Result.Done;
             }
             finally
             {
@@ -178,16 +178,16 @@ namespace Torvolio.PlugIns.RoofConstruction
             // A cancelled dialog discards the dormer, and the tool still finishes.
             obj.Dispose();
           }
-          return Tool.Result.Finished;
+          return Tool.Result.Done;
         }
 
-        return Tool.Result.OK;
+        return Tool.Result.GoOn;
 
       }
       catch (Exception ex)
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Error);
-        return Tool.Result.Error;
+        return Tool.Result.Abort;
       }
     }
 
@@ -376,12 +376,12 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.UpdateAllViews(ViewUpdateReason.CursorDraw);
           }
         }
-        return Tool.Result.OK;
+        return Tool.Result.GoOn;
       }
       catch (Exception ex)
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Error);
-        return Tool.Result.OK;
+        return Tool.Result.GoOn;
       }
     }
 
@@ -407,7 +407,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       catch (Exception ex)
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Error);
-        return Tool.Result.OK;
+        return Tool.Result.GoOn;
       }
     }
 

@@ -11,7 +11,6 @@ using Torvolio.CyGUI.Sketches;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyCore.Util;
 
 namespace Torvolio.PlugIns.RoofConstruction
 {
@@ -141,12 +140,12 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if (optHeadVisible.Checked)
 			{
 				ShowHead();
-				p_Cornice.Typ = ePrincipalCorniceType.Head;
+				p_Cornice.Typ = ePrincipalCorniceType.nothing;
 			}
 
 			if (optCornice1.Checked)
 			{
-				p_Cornice.Typ = ePrincipalCorniceType.Cornice;
+				p_Cornice.Typ = ePrincipalCorniceType.Typ1;
 
 				Vector2List vlCornice = new Vector2List();
 				vlCornice.Add(new Vector2(0.45, 0.35));
@@ -164,7 +163,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			if (optCornice2.Checked)
 			{
-				p_Cornice.Typ = ePrincipalCorniceType.Cornice2;
+				p_Cornice.Typ = ePrincipalCorniceType.Typ2;
 				UpdateSketches();
 
 				Vector2List vlCornice = new Vector2List();
@@ -182,7 +181,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			if (optCornice3.Checked)
 			{
-				p_Cornice.Typ = ePrincipalCorniceType.Cornice3;
+				p_Cornice.Typ = ePrincipalCorniceType.Typ3;
 				UpdateSketches();
 
 				Vector2List vlCornice = new Vector2List();
@@ -224,7 +223,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// Setting the radio buttons below raises their CheckedChanged handlers, which call
 			// OnDialogPageChanged. This flag makes any re-entry return at once instead of looping.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.nothingMoreToDo;
+				return UpdateDialogDataResult.NoOperation;
 
 			updatingDialogData = true;
 			RoofStyleBaseProperties rsProps = Data as RoofStyleBaseProperties;
@@ -233,7 +232,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// The flag must be cleared on every exit path. If it stayed set, every later call
 				// would return nothingMoreToDo and the page would stop updating.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.unchanged;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			PrincipalCorniceProperties cornice = rsProps.DefaultCrease.Cornice;
 
@@ -249,16 +248,16 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// A type without a case here leaves the radio buttons as they were.
 				switch (cornice.Typ)
 				{
-					case ePrincipalCorniceType.Head:
+					case ePrincipalCorniceType.nothing:
 						optHeadVisible.Checked = true;
 						break;
-					case ePrincipalCorniceType.Cornice:
+					case ePrincipalCorniceType.Typ1:
 						optCornice1.Checked = true;
 						break;
-					case ePrincipalCorniceType.Cornice2:
+					case ePrincipalCorniceType.Typ2:
 						optCornice2.Checked = true;
 						break;
-					case ePrincipalCorniceType.Cornice3:
+					case ePrincipalCorniceType.Typ3:
 						optCornice3.Checked = true;
 						break;
 				}
@@ -271,7 +270,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				numBoardWidth.Value   = cornice.BoardWidth;
 				numHeight.Value       = cornice.Height;
 				numSectionAngle.Value = cornice.Angle;
-				result = UpdateDialogDataResult.modified;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -285,8 +284,8 @@ namespace Torvolio.PlugIns.RoofConstruction
 					// Sparren wird am Gesims ausgeklinkt
 					rp.HeadDistance = rsProps.DefaultCrease.Cornice.Height - rsProps.DefaultCrease.Cornice.BoardWidth;
 					// The rafter tip is cut square to the rafter axis and notched at the cornice.
-					rp.CutType1 = eRafterCutType.TransverseToAxes;
-					rp.CutType2 = eRafterCutType.RebateNotch;
+					rp.CutType1 = eRafterCutType.eVertical;
+					rp.CutType2 = eRafterCutType.eHorizontal;
 				}
 
 				if (optCornice2.Checked) 
@@ -296,24 +295,24 @@ namespace Torvolio.PlugIns.RoofConstruction
 					if (optAngle.Checked) 
 					{
 						// Sparren wird unter Angabe eines Winkels geschnitten 
-						rp.CutType1 = eRafterCutType.ByAngle;
+						rp.CutType1 = eRafterCutType.eAngleGlobal;
 						rp.CutAngle1 = numSectionAngle.Value;
 					}
 					else
 					{
 						// Sparren wird senkrecht geschnitten
-						rp.CutType1 = eRafterCutType.Vertical;
+						rp.CutType1 = eRafterCutType.eVertical;
 					}
 					// Sparren wird nicht angeschnitten
-					rp.CutType2 = eRafterCutType.NoCut;
+					rp.CutType2 = eRafterCutType.eNothing;
 				}
 
 				if (optCornice3.Checked) 
 				{
 					// Sparren wird senkrecht geschnitten
-					rp.CutType1 = eRafterCutType.Vertical;
+					rp.CutType1 = eRafterCutType.eVertical;
 					// Sparren wird nicht angeschnitten
-					rp.CutType2 = eRafterCutType.NoCut;
+					rp.CutType2 = eRafterCutType.eNothing;
 				}
 
 				cornice.Height       = numHeight.Value;
@@ -336,7 +335,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                     }
 
                 }
-				result = UpdateDialogDataResult.fireGlobalUpdate;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			// The Enabled state is set further down, so this check sees the state left by the
@@ -484,7 +483,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numBoardWidth.MinValue = 0.001;
             this.numBoardWidth.Name = "numBoardWidth";
             this.numBoardWidth.Value = 0.02;
-            this.numBoardWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.length;
+            this.numBoardWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numSectionAngle
             // 
@@ -494,7 +493,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numSectionAngle.MaxValue = 6.2831;
             this.numSectionAngle.Name = "numSectionAngle";
             this.numSectionAngle.Value = 0.7853500001100001;
-            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.angle;
+            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
             // 
             // optAngle
             // 
@@ -516,7 +515,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numHeight.MinValue = 0.05;
             this.numHeight.Name = "numHeight";
             this.numHeight.Value = 0.19;
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // EavesDetails
             // 

@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				if (updatingDialogData == true)
 				{
-					return UpdateDialogDataResult.Ok;
+					return UpdateDialogDataResult.NoOperation;
 				}
 
 				updatingDialogData = true;
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				if (jsip == null)
 				{
 					updatingDialogData = false;
-					return UpdateDialogDataResult.Error;
+					return UpdateDialogDataResult.DataTypeInvalid;
 				}
 
 				UpdateDialogDataResult result;
@@ -119,25 +119,25 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 					switch (jsip.VariableValue)
 					{
-						case JampSillVariable.SupportHeight:
+						case JampSillVariable.SupportHeight_h:
 							optSupportHeight.Checked = true;
 							break;
 
 						default:
-						case JampSillVariable.EavesHeight:
+						case JampSillVariable.EavesHeight_d:
 							optEavesHeight.Checked = true;
 							break;
 
-						case JampSillVariable.Distance:
+						case JampSillVariable.Distance_a:
 							optDistance.Checked = true;
 							break;
 
-						case JampSillVariable.Wood:
+						case JampSillVariable.DistancetoKerv_r:
 							optWood.Checked = true;
 							break;
 					}
 
-					result = UpdateDialogDataResult.OkReportChange;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 				else
 				{					
@@ -150,25 +150,25 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 					if (optSupportHeight.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.SupportHeight;
+						jsip.VariableValue = JampSillVariable.SupportHeight_h;
 					}
 
 					if (optEavesHeight.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.EavesHeight;
+						jsip.VariableValue = JampSillVariable.EavesHeight_d;
 					}
 
 					if (optDistance.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.Distance;
+						jsip.VariableValue = JampSillVariable.Distance_a;
 					}
 
 					if (optWood.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.Wood;
+						jsip.VariableValue = JampSillVariable.DistancetoKerv_r;
 					}
 					
-					result = UpdateDialogDataResult.OkUpdateData;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 
 				updatingDialogData = false;
@@ -238,7 +238,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numWidth.MinValue = ((double)(-1000));
 			this.numWidth.Name = "numWidth";
 			this.numWidth.Value = 0.15;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numWidth.ValueChanged += new System.EventHandler(this.OnNumWidth_ValueChanged);
 			// 
 			// numSupportHeight
@@ -250,7 +250,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numSupportHeight.MinValue = ((double)(-1000));
 			this.numSupportHeight.Name = "numSupportHeight";
 			this.numSupportHeight.Value = 0.15;
-            this.numSupportHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
+            this.numSupportHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numSupportHeight.ValueChanged += new System.EventHandler(this.OnNumSupportHeight_ValueChanged);
 			this.numSupportHeight.Leave += new System.EventHandler(this.OnNumSupportHeight_Leave);
 			// 
@@ -278,7 +278,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numThickness.MinValue = ((double)(-1000));
 			this.numThickness.Name = "numThickness";
 			this.numThickness.Value = 0.15;
-            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
+            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numThickness.ValueChanged += new System.EventHandler(this.OnNumThickness_ValueChanged);
 			// 
 			// lblRightAngledWood
@@ -295,7 +295,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numRightAngledWood.MinValue = ((double)(-1000));
 			this.numRightAngledWood.Name = "numRightAngledWood";
 			this.numRightAngledWood.Value = 0.15;
-            this.numRightAngledWood.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
+            this.numRightAngledWood.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numRightAngledWood.ValueChanged += new System.EventHandler(this.OnNumRightAngledWood_ValueChanged);
 			// 
 			// lblDistance
@@ -312,7 +312,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numDistance.MinValue = ((double)(-1000));
 			this.numDistance.Name = "numDistance";
 			this.numDistance.Value = 0.15;
-            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
+            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDistance.ValueChanged += new System.EventHandler(this.OnNumDistance_ValueChanged);
 			// 
 			// grpVariableValue
@@ -444,24 +444,24 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight:
+				case JampSillVariable.EavesHeight_d:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance:
+				case JampSillVariable.Distance_a:
 
 					numDistance.Value = jampProps.GetDistance();
 					jampProps.Distance_a = numDistance.Value;
 					break;
 
-				case JampSillVariable.Wood:
+				case JampSillVariable.DistancetoKerv_r:
 					numRightAngledWood.Value = jampProps.GetWood();
 					jampProps.DistKerf_r = numRightAngledWood.Value;
 					break;
 
 
 				default:
-				case JampSillVariable.SupportHeight:
+				case JampSillVariable.SupportHeight_h:
 					break;
 			}
 
@@ -484,19 +484,19 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight:
+				case JampSillVariable.EavesHeight_d:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance:
+				case JampSillVariable.Distance_a:
 					numDistance.Value = jampProps.GetDistance();
 					break;
 
-				case JampSillVariable.Wood:
+				case JampSillVariable.DistancetoKerv_r:
 					numRightAngledWood.Value = jampProps.GetWood();
 					break;
 
-				case JampSillVariable.SupportHeight:
+				case JampSillVariable.SupportHeight_h:
 					numSupportHeight.Value = jampProps.GetSupportheight();
 					break;
 			}
@@ -513,18 +513,18 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight:
+				case JampSillVariable.EavesHeight_d:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance:
+				case JampSillVariable.Distance_a:
 					numDistance.Value = jampProps.GetDistance();
 					break;
 
-				case JampSillVariable.Wood:
+				case JampSillVariable.DistancetoKerv_r:
 					break;
 
-				case JampSillVariable.SupportHeight:
+				case JampSillVariable.SupportHeight_h:
 					numSupportHeight.Value = jampProps.GetSupportheight();
 					break;
 			}
@@ -540,18 +540,18 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight:
+				case JampSillVariable.EavesHeight_d:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance:
+				case JampSillVariable.Distance_a:
 					break;
 
-				case JampSillVariable.Wood:
+				case JampSillVariable.DistancetoKerv_r:
 					numRightAngledWood.Value = jampProps.GetWood();
 					break;
 
-				case JampSillVariable.SupportHeight:
+				case JampSillVariable.SupportHeight_h:
 					numSupportHeight.Value = jampProps.GetSupportheight();
 					break;
 			}

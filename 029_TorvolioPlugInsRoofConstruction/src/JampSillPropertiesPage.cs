@@ -16,7 +16,6 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Elements.Attributes;
 using Torvolio.CyCore;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CyRoof;
@@ -100,7 +99,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// so they cannot write half-loaded values back into the section.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			updatingDialogData = true;
 			RoofStyleBaseProperties roofStyle = Data as RoofStyleBaseProperties;
@@ -114,7 +113,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if( jampsillProps == null )
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.Invalid;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			UpdateDialogDataResult result;
 			if( updateDialogData == false )
@@ -128,7 +127,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				numJambSillHeight.Value=jampsillProps.GetJambSillHeight();
 				numJambSillHeightBE.Value=jampsillProps.GetJambSillHeightBE();
 				FillCboTransferHeight();
-				result = UpdateDialogDataResult.DataReadOnly;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -137,7 +136,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				crease.ConstructionThickness = numConstructionThickness.Value;
 				jampsillProps.JambWallDistance = numJambWallDistance.Value;
 				
-				result = UpdateDialogDataResult.DataChanged;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			updatingDialogData = false;
 			return result;

@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             // into this method. The flag makes those nested calls return without doing anything.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.Nothing;
+                return UpdateDialogDataResult.NoOperation;
             }
             this.updatingDialogData = true;
             RoofStyleBaseProperties baseProperties = base.Data as RoofStyleBaseProperties;
@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             if (baseProperties == null)
             {
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.SkippedPageDependingOnDataType;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             UpdateDialogDataResult result;
             bool previewUpdated = false;
@@ -105,34 +105,34 @@ namespace Torvolio.PlugIns.RoofConstruction
                 this.rafterProperties = (RafterProperties)defaultCrease.Rafter.Clone();
                 switch (this.rafterProperties.CutType1)
                 {
-                    case eRafterCutType.ect_Verticel:
+                    case eRafterCutType.eVertical:
                         this.optVertical.Checked = true;
                         break;
-                    case eRafterCutType.ect_Horizontal:
+                    case eRafterCutType.eHorizontal:
                         this.optHorizontal.Checked = true;
                         break;
-                    case eRafterCutType.ect_Angle:
+                    case eRafterCutType.eAngleGlobal:
                         this.optAngle.Checked = true;
                         break;
-                    case eRafterCutType.ect_RightAngle:
+                    case eRafterCutType.eRightAngled:
                         this.optRightAngled.Checked = true;
                         break;
                 }
                 switch (this.rafterProperties.CutType2)
                 {
-                    case eRafterCutType.ect_None:
+                    case eRafterCutType.eNothing:
                         this.chkSectionTwo.Checked = false;
                         this.grpSectionTwo.Enabled = false;
                         break;
-                    case eRafterCutType.ect_Horizontal:
+                    case eRafterCutType.eHorizontal:
                         this.chkSectionTwo.Checked = true;
                         this.optSectTwoHoriz.Checked = true;
                         break;
-                    case eRafterCutType.ect_AngleOfProjectedUpperEdge:
+                    case eRafterCutType.eAngleLocal:
                         this.chkSectionTwo.Checked = true;
                         this.optSectionAngle.Checked = true;
                         break;
-                    case eRafterCutType.ect_RightAngle:
+                    case eRafterCutType.eRightAngled:
                         this.chkSectionTwo.Checked = true;
                         this.optRightAngled.Checked = true;
                         break;
@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // Control enabling depends on the radio and check states just set, so it runs
                 // after both switches.
                 this.UpdateControlStates();
-                result = UpdateDialogDataResult.NO;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -152,9 +152,9 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // A horizontal first cut allows no second section. The second cut is forced to
                 // none, and the checkbox and group are cleared so the controls match the stored
                 // value.
-                if (this.rafterProperties.CutType1 == eRafterCutType.ect_Horizontal)
+                if (this.rafterProperties.CutType1 == eRafterCutType.eHorizontal)
                 {
-                    this.rafterProperties.CutType2 = eRafterCutType.ect_None;
+                    this.rafterProperties.CutType2 = eRafterCutType.eNothing;
                     this.chkSectionTwo.Checked = false;
                     this.grpSectionTwo.Enabled = false;
                 }
@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                         crease.Rafter = (RafterProperties)this.rafterProperties.Clone();
                     }
                 }
-                result = UpdateDialogDataResult.YES;
+                result = UpdateDialogDataResult.DataValidated;
             }
             // The load path does not draw, so the preview is drawn here from the stored default
             // crease.
@@ -213,21 +213,21 @@ namespace Torvolio.PlugIns.RoofConstruction
         {
             if (this.optVertical.Checked)
             {
-                return eRafterCutType.ect_Verticel;
+                return eRafterCutType.eVertical;
             }
             if (this.optHorizontal.Checked)
             {
-                return eRafterCutType.ect_Horizontal;
+                return eRafterCutType.eHorizontal;
             }
             if (this.optAngle.Checked)
             {
-                return eRafterCutType.ect_Angle;
+                return eRafterCutType.eAngleGlobal;
             }
             if (this.optRightAngled.Checked)
             {
-                return eRafterCutType.ect_RightAngle;
+                return eRafterCutType.eRightAngled;
             }
-            return eRafterCutType.ect_None;
+            return eRafterCutType.eNothing;
         }
 
         /// <summary>
@@ -238,21 +238,21 @@ namespace Torvolio.PlugIns.RoofConstruction
         {
             if (!this.grpSectionTwo.Enabled || !this.chkSectionTwo.Checked)
             {
-                return eRafterCutType.ect_None;
+                return eRafterCutType.eNothing;
             }
             if (this.optSectTwoHoriz.Checked)
             {
-                return eRafterCutType.ect_Horizontal;
+                return eRafterCutType.eHorizontal;
             }
             if (this.optSectionAngle.Checked)
             {
-                return eRafterCutType.ect_AngleOfProjectedUpperEdge;
+                return eRafterCutType.eAngleLocal;
             }
             if (this.optRightAngled.Checked)
             {
-                return eRafterCutType.ect_RightAngle;
+                return eRafterCutType.eRightAngled;
             }
-            return eRafterCutType.ect_None;
+            return eRafterCutType.eNothing;
         }
 
         private void InitializeComponent()
@@ -308,7 +308,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numAngle.MinValue = -360D;
             this.numAngle.Name = "numAngle";
             this.numAngle.Value = 0.78535000011000014D;
-            this.numAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.vt_Angle;
+            this.numAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
             // 
             // optAngle
             // 
@@ -366,7 +366,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numSectionLength.MinValue = -1D;
             this.numSectionLength.Name = "numSectionLength";
             this.numSectionLength.Value = 1D;
-            this.numSectionLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.vt_Distance;
+            this.numSectionLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // label1
             // 
@@ -382,7 +382,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numSectionAngle.MinValue = -360D;
             this.numSectionAngle.Name = "numSectionAngle";
             this.numSectionAngle.Value = 0.78535000011000014D;
-            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.vt_Angle;
+            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
             // 
             // optSectionAngle
             // 
@@ -458,9 +458,9 @@ namespace Torvolio.PlugIns.RoofConstruction
             {
                 // The angle measurement is shown only when there is no second cut. A second cut
                 // moves the relevant corner away from point 0.
-                case eRafterCutType.ect_RightAngle:
+                case eRafterCutType.eRightAngled:
                     {
-                        if (props.CutType2 == eRafterCutType.ect_None)
+                        if (props.CutType2 == eRafterCutType.eNothing)
                         {
                             // A right-angled cut lies at pitch minus 90 degrees. For example, a 30
                             // degree pitch gives -60 degrees.
@@ -470,7 +470,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                         }
                         break;
                     }
-                case eRafterCutType.ect_Verticel:
+                case eRafterCutType.eVertical:
                     {
                         // Points 0 and 1 span the head cut, so this measures the length of the
                         // plumb or level face.
@@ -478,15 +478,15 @@ namespace Torvolio.PlugIns.RoofConstruction
                         this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
                         break;
                     }
-                case eRafterCutType.ect_Horizontal:
+                case eRafterCutType.eHorizontal:
                     {
                         sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[0], poly[1]), 25);
                         this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
                         break;
                     }
-                case eRafterCutType.ect_Angle:
+                case eRafterCutType.eAngleGlobal:
                     {
-                        if (props.CutType2 == eRafterCutType.ect_None)
+                        if (props.CutType2 == eRafterCutType.eNothing)
                         {
                             // The angle is negated to match the downward head direction used in
                             // CreateRafterPoly.
@@ -498,9 +498,9 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             switch (props.CutType2)
             {
-                case eRafterCutType.ect_Horizontal:
+                case eRafterCutType.eHorizontal:
                     {
-                        if (props.CutType1 != eRafterCutType.ect_Horizontal)
+                        if (props.CutType1 != eRafterCutType.eHorizontal)
                         {
                             // Points 1 and 2 are the ends of the second section when one exists.
                             sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[1], poly[2]), 25);
@@ -508,21 +508,21 @@ namespace Torvolio.PlugIns.RoofConstruction
                         }
                         break;
                     }
-                case eRafterCutType.ect_AngleOfProjectedUpperEdge:
+                case eRafterCutType.eAngleLocal:
                     {
                         sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[1], poly[2]), 25);
                         this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
                         break;
                     }
-                case eRafterCutType.ect_None:
+                case eRafterCutType.eNothing:
                     {
                         break;
                     }
-                case eRafterCutType.ect_RightAngle:
+                case eRafterCutType.eRightAngled:
                     {
                         break;
                     }
-                case eRafterCutType.ect_Verticel:
+                case eRafterCutType.eVertical:
                     {
                         break;
                     }
@@ -562,16 +562,16 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             switch (props.CutType1)
             {
-                case eRafterCutType.ect_RightAngle:
+                case eRafterCutType.eRightAngled:
                     headAngle = Util.RadiansToDegrees(crease.Pitch) - 90.0;
                     break;
-                case eRafterCutType.ect_Verticel:
+                case eRafterCutType.eVertical:
                     headAngle = -90.0;
                     break;
-                case eRafterCutType.ect_Horizontal:
+                case eRafterCutType.eHorizontal:
                     headAngle = 0.0;
                     break;
-                case eRafterCutType.ect_Angle:
+                case eRafterCutType.eAngleGlobal:
                     // The angle comes from the crease's own rafter, not from props, and is negated
                     // so the cut runs downward.
                     headAngle = -Util.RadiansToDegrees(crease.Rafter.CutAngle1);
@@ -629,9 +629,9 @@ namespace Torvolio.PlugIns.RoofConstruction
             // second section still fits.
             double headOffset = -upperEdge.GetDistanceTo(headPoint);
             headOffset /= 100.0;
-            if (crease.Rafter.CutType2 != eRafterCutType.ect_None && crease.Rafter.CutType1 != eRafterCutType.ect_Horizontal && crease.Rafter.Height - headOffset > 0.001)
+            if (crease.Rafter.CutType2 != eRafterCutType.eNothing && crease.Rafter.CutType1 != eRafterCutType.eHorizontal && crease.Rafter.Height - headOffset > 0.001)
             {
-                if (crease.Rafter.CutType2 == eRafterCutType.ect_Horizontal)
+                if (crease.Rafter.CutType2 == eRafterCutType.eHorizontal)
                 {
                     sectionTwoAngle = 0.0;
                 }

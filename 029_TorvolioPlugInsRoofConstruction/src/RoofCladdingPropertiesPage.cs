@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       // Re-entry guard: setting control values can raise change handlers that call back in here; a
       // nested call returns None without touching controls or data.
       if (updatingDialogData)
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
       updatingDialogData = true;
 
       // Comprueba que el origen de datos sea del tipo correcto.
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       if (roofCladdProps == null)
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.Error;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
 
       // Comprueba que el origen de datos tiene propiedades de cubierta.
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       if (props == null)
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.Error;
+        return UpdateDialogDataResult.DataTypeInvalid;
       }
 
       UpdateDialogDataResult result;
@@ -152,7 +152,7 @@ namespace Torvolio.PlugIns.RoofConstruction
           }
         }
 
-        result = UpdateDialogDataResult.FromDataObject;
+        result = UpdateDialogDataResult.DialogUpdated;
       }
       else
       {
@@ -178,7 +178,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         props.ValleyFlushingOffset = numValleyFlushingOffset.Value;
         props.ValleyFlushingThickness = numValleyFlushingThickness.Value;
 
-        result = UpdateDialogDataResult.ToDataObject;
+        result = UpdateDialogDataResult.DataValidated;
       }
 
       // Panel enabling runs in both directions, so after a load or a save each detail panel is

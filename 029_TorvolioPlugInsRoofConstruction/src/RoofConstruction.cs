@@ -6,15 +6,12 @@ using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Collections;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.RoofPanels;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.ResultData;
-using Torvolio.CaltaRa.UndoRedo;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
@@ -23,7 +20,6 @@ using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Tags;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct;
 using Torvolio.CyPlugIn;
@@ -430,7 +426,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			if (view != null && view.IsGraphicView && view.Document != null)
 			{
-				RoofToolRect roofToolRect = new RoofToolRect(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nonexclusive);
+				RoofToolRect roofToolRect = new RoofToolRect(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nestable);
 				view.Document.ToolStack.Push(roofToolRect, true);
 			}
 		}
@@ -439,7 +435,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			if (view != null && view.IsGraphicView && view.Document != null)
 			{
-				RoofToolPoly roofToolPoly = new RoofToolPoly(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nonexclusive);
+				RoofToolPoly roofToolPoly = new RoofToolPoly(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nestable);
 				view.Document.ToolStack.Push(roofToolPoly, true);
 			}
 		}
@@ -461,7 +457,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// The how-tool receives the ID of the dormer shape tool it sits under, which
 				// selects the dormer type.
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeOnePoint toolDormerShapeOnePoint = new ToolDormerShapeOnePoint(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow1"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
+				ToolDormerShapeOnePoint toolDormerShapeOnePoint = new ToolDormerShapeOnePoint(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow1"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeOnePoint, true);
 			}
 		}
@@ -472,7 +468,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				eDormerTypes edormerTypes = eDormerTypes.Gable;
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeTwoPoints toolDormerShapeTwoPoints = new ToolDormerShapeTwoPoints(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow2Points"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
+				ToolDormerShapeTwoPoints toolDormerShapeTwoPoints = new ToolDormerShapeTwoPoints(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow2Points"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeTwoPoints, true);
 			}
 		}
@@ -483,7 +479,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				eDormerTypes edormerTypes = eDormerTypes.Gable;
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeRelative toolDormerShapeRelative = new ToolDormerShapeRelative(view.Document, view.ActiveFoil, ResourceHelper.GetString("strHowPlaceReference"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
+				ToolDormerShapeRelative toolDormerShapeRelative = new ToolDormerShapeRelative(view.Document, view.ActiveFoil, ResourceHelper.GetString("strHowPlaceReference"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeRelative, true);
 			}
 		}
@@ -576,7 +572,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					dormerMainPage.Text = ResourceHelper.GetString("DormerTriangle");
 					RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 					{
-						RoofSectionType.Triangle
+						RoofSectionType.DormerTriangleWing
 					};
 					RoofConstruction.DormerShowPage1(a, e, a_rstAcceptUR, null, 0);
 					DormerTrianglePage dormerTrianglePage = new DormerTrianglePage();
@@ -603,7 +599,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					dormerMainPage.Text = ResourceHelper.GetString("DormerArc");
 					RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 					{
-						RoofSectionType.Triangle
+						RoofSectionType.DormerTriangleWing
 					};
 					RoofConstruction.DormerShowPage1(a, e, a_rstAcceptUR, null, 0);
 					DormerArcPage dormerArcPage = new DormerArcPage();
@@ -638,7 +634,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						RoofSectionType[] a_rstAcceptN = new RoofSectionType[1];
 						RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 						{
-							RoofSectionType.Triangle
+							RoofSectionType.DormerTriangleWing
 						};
 						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
 						break;
@@ -647,13 +643,13 @@ namespace Torvolio.PlugIns.RoofConstruction
 					{
 						RoofSectionType[] a_rstAcceptN = new RoofSectionType[]
 						{
-							RoofSectionType.Triangle,
-							RoofSectionType.Quad
+							RoofSectionType.DormerTriangleWing,
+							RoofSectionType.Hipped
 						};
 						RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 						{
-							RoofSectionType.Quad,
-							RoofSectionType.Quad2
+							RoofSectionType.Hipped,
+							RoofSectionType.Hipped
 						};
 						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
 						break;
@@ -662,15 +658,15 @@ namespace Torvolio.PlugIns.RoofConstruction
 					{
 						RoofSectionType[] a_rstAcceptN = new RoofSectionType[]
 						{
-							RoofSectionType.Triangle,
-							RoofSectionType.Quad,
-							RoofSectionType.Trapez,
-							RoofSectionType.Quad2
+							RoofSectionType.DormerTriangleWing,
+							RoofSectionType.Hipped,
+							RoofSectionType.DormerTrapezWing,
+							RoofSectionType.Hipped
 						};
 						RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 						{
-							RoofSectionType.Quad,
-							RoofSectionType.Quad2
+							RoofSectionType.Hipped,
+							RoofSectionType.Hipped
 						};
 						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
 						break;
@@ -916,7 +912,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 								document.DocUndoManager.AddElement(baseWall);
 								// Each object is added to the open undo entry first and inserted
 								// with DontUndo, so the whole import undoes as one step.
-								document.Insert(baseWall, activeFoil, Document.UndoMode.DontUndo);
+								document.Insert(baseWall, activeFoil, Document.UndoMode.None);
 							}
 						}
 					}
@@ -929,7 +925,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						AECEvents.FireOnInsertBaseObject(baseRoofShape, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofShape.ConstructSolidGeometryEx(true, true);
 						document.DocUndoManager.AddElement(baseRoofShape);
-						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.DontUndo);
+						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.None);
 					}
 					BaseRoofMergeGroup baseRoofMergeGroup = xmlroofImport.RoofObject as BaseRoofMergeGroup;
 					if (baseRoofMergeGroup != null)
@@ -938,7 +934,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						AECEvents.FireOnInsertBaseObject(baseRoofMergeGroup, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofMergeGroup.ConstructSolidGeometryEx(true);
 						document.DocUndoManager.AddElement(baseRoofMergeGroup);
-						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.DontUndo);
+						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.None);
 					}
 				}
 			}
@@ -964,21 +960,21 @@ namespace Torvolio.PlugIns.RoofConstruction
 			try
 			{
 				BEnvironment environment = AECManager.GetEnvironment(a_iView.Document);
-				BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BaseRoofShape));
-				BaseObjectCollList objects2 = environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BaseRoofShapeEx));
+				BaseObjectCollList objects = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofShape));
+				BaseObjectCollList objects2 = environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseRoofShapeEx));
 				objects.AddRange(objects2);
 				// Only beams without a parent are collected; beams owned by a roof are presumably
 				// reported through the roof collection.
-				List<BeamPurlin> list = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamPurlin)).OfType<BeamPurlin>()
+				List<BeamPurlin> list = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamPurlin)).OfType<BeamPurlin>()
 				where a.Parent == null
 				select a).ToList<BeamPurlin>();
-				List<BeamTiePiece> list2 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamTiePiece)).OfType<BeamTiePiece>()
+				List<BeamTiePiece> list2 = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamTiePiece)).OfType<BeamTiePiece>()
 				where a.Parent == null
 				select a).ToList<BeamTiePiece>();
-				List<BeamRafter> list3 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamRafter)).OfType<BeamRafter>()
+				List<BeamRafter> list3 = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamRafter)).OfType<BeamRafter>()
 				where a.Parent == null
 				select a).ToList<BeamRafter>();
-				List<BeamAngleValley> list4 = (from a in environment.GetObjects(ObjectSearchScope.AllCategories, null, typeof(BeamAngleValley)).OfType<BeamAngleValley>()
+				List<BeamAngleValley> list4 = (from a in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BeamAngleValley)).OfType<BeamAngleValley>()
 				where a.Parent == null
 				select a).ToList<BeamAngleValley>();
 				// Nothing is shown when the document contains no roofs or free beams.
@@ -1013,7 +1009,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					}
 					// The writer is created before the dialog but writes only if the user confirms
 					// with OK.
-					TimberListReportWriter timberListReportWriter = new TimberListReportWriter(timberListData, true);
+					AECTimberReportWriter timberListReportWriter = new AECTimberReportWriter(timberListData, true);
 					if (timberListData.ShowDialog() == DialogResult.OK)
 					{
 						timberListReportWriter.Write();
@@ -1201,7 +1197,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				basePropertiesCollList.Add(new BaseLayoutProperties(baseDormerShape2.RightWallLayoutProps));
 				// The last argument is false for paste and true when moving an existing dormer in
 				// GetTargetEvent.
-				DormerToolOneP tool = new DormerToolOneP(e.ActiveView.Document, e.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nonexclusive, baseDormerShape2.DormerProperties.Typ, basePropertiesCollList, baseDormerShape2, false);
+				DormerToolOneP tool = new DormerToolOneP(e.ActiveView.Document, e.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nestable, baseDormerShape2.DormerProperties.Typ, basePropertiesCollList, baseDormerShape2, false);
 				e.ActiveView.Document.ToolStack.Push(tool, true);
 			}
 		}
@@ -1226,7 +1222,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				basePropertiesCollList.Add(new BaseLayoutProperties(baseDormerShape.RightWallLayoutProps));
 				// Uses the application's active view, not one passed in, so it assumes a view is
 				// active when a dormer is moved.
-				e.Tool = new DormerToolOneP(Application.ActiveView.Document, Application.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nonexclusive, baseDormerShape.DormerProperties.Typ, basePropertiesCollList, baseDormerShape, true);
+				e.Tool = new DormerToolOneP(Application.ActiveView.Document, Application.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nestable, baseDormerShape.DormerProperties.Typ, basePropertiesCollList, baseDormerShape, true);
 			}
 		}
 

@@ -6,10 +6,8 @@ using System.Windows.Forms;
 using Infragistics.Win.Misc;
 
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.DlgPages;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.GdlParameters;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyGUI.Base;
@@ -192,18 +190,18 @@ namespace Torvolio.PlugIns.RoofConstruction
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			object roof = this.Data;
 			if (!(roof is RoofStyleBaseProperties))
-				return UpdateDialogDataResult.Failure;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			// The flag stays set while the result is decided, so any event raised in that time is
 			// not handled as a new edit.
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
-				result = UpdateDialogDataResult.NotUpdated;
+				result = UpdateDialogDataResult.DialogUpdated;
 			else
-				result = UpdateDialogDataResult.Success;
+				result = UpdateDialogDataResult.DataValidated;
 			this.updatingDialogData = false;
 			return result;
 		}

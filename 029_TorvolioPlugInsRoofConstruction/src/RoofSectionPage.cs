@@ -12,11 +12,9 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
-using Torvolio.CyGUI.Property;
 using Infragistics.Win;
 using Infragistics.Win.Misc;
 using Torvolio.CyMath;
-using Torvolio.CyVisu.Presentation;
 using Torvolio.CyVisu.Public;
 using Infragistics.Win.UltraWinEditors;
 using FenviVan.MelvaTix;
@@ -195,7 +193,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numPitch.Name = "numPitch";
             this.numPitch.RoundValue = false;
             this.numPitch.Value = 1;
-            this.numPitch.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Pitch;
+            this.numPitch.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
             // 
             // lblHeight
             // 
@@ -257,7 +255,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
 
             this.updatingDialogData = true;
             RoofStyleBaseProperties dat = this.Data as RoofStyleBaseProperties;
@@ -266,7 +264,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // The flag has to be cleared before this early return, or every later call would
                 // return None.
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.Returned;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             //Enable Panel
@@ -274,7 +272,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numHeight.Enabled = true;
             // A MonoPitchReverse section always gets pitch and height disabled. Every other type
             // re-enables them on each call.
-            if(dat.RoofSections[sIdx].Type == RoofSectionType.MonoPitchReverse)
+            if(dat.RoofSections[sIdx].Type == RoofSectionType.GableEnd)
             {
                 this.numPitch.Enabled = false;
                 this.numHeight.Enabled = false;
@@ -305,7 +303,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 this.numHeight.Value = rs.RoofCreases[this.creaseIndex].Height;
                 this.numProjection.Value = rs.RoofCreases[this.creaseIndex].Projection;
 
-                result = UpdateDialogDataResult.Loaded;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -320,7 +318,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 rs.InitCreasesOfSection();
                 rs.SetParents();
                 rs.CalcCreases();
-                result = UpdateDialogDataResult.Saved;
+                result = UpdateDialogDataResult.DataValidated;
             }
             this.updatingDialogData = false;
             return result;

@@ -2,14 +2,11 @@ using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Display;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath;
-using Torvolio.CyModel;
-using Torvolio.CyCore.Interfaces;
 
 namespace Torvolio.PlugIns.RoofConstruction
 {
@@ -52,11 +49,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// The base class picks the contour; only an Ok result continues into roof creation.
 			Tool.Result res = base.TransferPoint (point);
 
-			if (res == Tool.Result.Ok)
+			if (res == Tool.Result.Done)
 			{
 				// The contour index is checked against the list bounds before it is used.
 				if (this.currentContour < 0 || this.outlineContours == null || this.currentContour >= this.outlineContours.Count)
-					return Tool.Result.Failed;
+					return Tool.Result.GoOn;
 
 				// An open contour needs at least three points to be closed into a roof outline;
 				// otherwise the tool fails.
@@ -65,7 +62,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					if (this.outlineContours[this.currentContour].PointCount > 2)
 						this.outlineContours[this.currentContour].Closed = true;
 					else
-						return Tool.Result.Failed;
+						return Tool.Result.GoOn;
 				}
 
 				this.outlineContours[this.currentContour].RemoveUnnecessaryPoints();
@@ -73,7 +70,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				Poly3 roofPoly = new Poly3(this.outlineContours[this.currentContour]);
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, roofPoly, this.properties);
 
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 
 			return res;

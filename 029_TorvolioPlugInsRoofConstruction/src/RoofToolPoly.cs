@@ -2,13 +2,10 @@ using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Display;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath;
-using Torvolio.CyModel;
-using Torvolio.CyCore.Interfaces;
 
 namespace Torvolio.PlugIns.RoofConstruction
 {
@@ -43,7 +40,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if(!aborted)
 			{
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 			else
 				this.Poly.Points.Clear();
@@ -58,10 +55,10 @@ namespace Torvolio.PlugIns.RoofConstruction
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result res = base.TransferPoint (point);
-			if(res == Torvolio.CyCore.Tools.Tool.Result.Finished)
+			if(res == Torvolio.CyCore.Tools.Tool.Result.Done)
 			{
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 
 			return res;
@@ -70,11 +67,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 		public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result res = base.OnKeyDown (sender, e, viewMap);
-			if (res == Tool.Result.Finished)
+			if (res == Tool.Result.Done)
 			{
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
 			}
-			else if (res == Tool.Result.Aborted)
+			else if (res == Tool.Result.Abort)
 				this.Poly.Points.Clear();
 
 			return res;

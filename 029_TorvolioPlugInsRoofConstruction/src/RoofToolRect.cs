@@ -3,13 +3,10 @@ using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Display;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath;
-using Torvolio.CyModel;
-using Torvolio.CyCore.Interfaces;
 
 namespace Torvolio.PlugIns.RoofConstruction
 {
@@ -39,7 +36,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			Tool.Result res = base.TransferPoint (point);
 
-			if (res == Torvolio.CyCore.Tools.Tool.Result.Finished)
+			if (res == Torvolio.CyCore.Tools.Tool.Result.Done)
 			{
 				// Rechteckspitzen immer in einer z-Ebene festlegen, unabhängig von der vom Fenster abgefragten z-Koordinate
 				Vector3 p2 = new Vector3(this.StartPoint);
@@ -59,7 +56,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, roofPoly, properties);
 
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 
 			return res;

@@ -4,12 +4,10 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Display;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath;
-using Torvolio.CyModel;
 using FenviVan.MelvaTix;
 
 namespace Torvolio.PlugIns.RoofConstruction

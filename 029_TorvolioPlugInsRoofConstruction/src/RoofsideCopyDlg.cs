@@ -379,14 +379,14 @@ namespace Torvolio.PlugIns.RoofConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NothingToDo;
+                return UpdateDialogDataResult.NoOperation;
             this.updatingDialogData = true;
 
             UpdateDialogDataResult result;
             if (updateDialogData)
-                result = UpdateDialogDataResult.ValidationError;
+                result = UpdateDialogDataResult.DataValidated;
             else
-                result = UpdateDialogDataResult.UpdateDialog;
+                result = UpdateDialogDataResult.DialogUpdated;
 
             this.updatingDialogData = false;
 

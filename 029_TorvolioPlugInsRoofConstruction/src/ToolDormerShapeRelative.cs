@@ -7,7 +7,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Tools.Relative;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -45,7 +44,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         public override void OnDataReceived(Result result)
         {
             cancelled = false;
-            if (result == Result.CANCEL || result == Result.DESCRIBED_CANCEL)
+            if (result == Result.Abort || result == Result.Abort)
             {
                 cancelled = true;
             }
@@ -74,7 +73,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             else
             {
                 base.Document.UpdateAllViews(ViewUpdateReason.TOOLCHANGED, currentViewMap);
-                base.Document.ToolStack.Pop(Result.DESCRIBED_CANCEL);
+                base.Document.ToolStack.Pop(Result.Abort);
             }
         }
 
@@ -171,14 +170,14 @@ namespace Torvolio.PlugIns.RoofConstruction
                     }
                     // A cancelled dialog also returns SUCCESS; FAILURE only means NewDormer
                     // returned null.
-                    return Result.SUCCESS;
+                    return Result.Done;
                 }
-                return Result.FAILURE;
+                return Result.GoOn;
             }
             catch (Exception ex)
             {
                 Logging.Log(this, ex);
-                return Result.CANCEL;
+                return Result.Abort;
             }
         }
     }

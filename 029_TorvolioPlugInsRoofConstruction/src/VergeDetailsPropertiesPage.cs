@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// which would otherwise call back into this method and into RafterDistanceChanged.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			updatingDialogData = true;
 			// Data must be a RoofStyleBaseProperties here; any other type throws instead of
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// The flag must be cleared on this early return, or every later update would be
 				// skipped.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			UpdateDialogDataResult result;
 			if (updateDialogData == false)
@@ -147,10 +147,10 @@ namespace Torvolio.PlugIns.RoofConstruction
 				numDistanceRafterWall.Value = vdp.DistanceRafterWall;
 				switch (vdp.HeadType)
 				{
-					case PurlinHeadType.OneCut:
+					case PurlinHeadType.AngledCut:
 						optOneCut.Checked = true;
 						break;
-					case PurlinHeadType.Circle:
+					case PurlinHeadType.Circle1:
 						optCircle.Checked = true;
 						break;
 					case PurlinHeadType.Default:
@@ -158,7 +158,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						optDefault.Checked = true;
 						break;
 				}
-				result = UpdateDialogDataResult.AllUpdated;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -175,13 +175,13 @@ namespace Torvolio.PlugIns.RoofConstruction
 				}
 				if (optOneCut.Checked)
 				{
-					vdp.HeadType = PurlinHeadType.OneCut;
+					vdp.HeadType = PurlinHeadType.AngledCut;
 				}
 				if (optCircle.Checked)
 				{
-					vdp.HeadType = PurlinHeadType.Circle;
+					vdp.HeadType = PurlinHeadType.Circle1;
 				}
-				result = UpdateDialogDataResult.DataUpdated;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			// Runs after both directions so the overhang field is editable only while the overhang
 			// option is selected.
@@ -243,7 +243,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numGutterOverhang.MinValue = -1000;
 			this.numGutterOverhang.Name = "numGutterOverhang";
 			this.numGutterOverhang.Value = 0.1;
-			this.numGutterOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Absolute;
+			this.numGutterOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			//
 			// optVisibleOverhang
 			//
@@ -273,7 +273,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numDistanceRafterVergeLine.MinValue = -1000;
 			this.numDistanceRafterVergeLine.Name = "numDistanceRafterVergeLine";
 			this.numDistanceRafterVergeLine.Value = 0.1;
-			this.numDistanceRafterVergeLine.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Absolute;
+			this.numDistanceRafterVergeLine.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			//
 			// lblDistanceRafterVergeLine
 			//
@@ -294,7 +294,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numDistanceRafterWall.MinValue = -1000;
 			this.numDistanceRafterWall.Name = "numDistanceRafterWall";
 			this.numDistanceRafterWall.Value = 0.1;
-			this.numDistanceRafterWall.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Absolute;
+			this.numDistanceRafterWall.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			//
 			// grpHeadTypes
 			//

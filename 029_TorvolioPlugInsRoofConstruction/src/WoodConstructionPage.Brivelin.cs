@@ -83,14 +83,14 @@ namespace Torvolio.PlugIns.RoofConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NothingUpdate;
+                return UpdateDialogDataResult.NoOperation;
             updatingDialogData = true;
 
             RoofStyleBaseProperties prop = Data as RoofStyleBaseProperties;
             if (prop == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.Fail;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             UpdateDialogDataResult result;
@@ -99,9 +99,9 @@ namespace Torvolio.PlugIns.RoofConstruction
                 RoofCrease crease = prop.DefaultCrease;
                 //采用构件集
                 chkInferiorPurlin.Checked = crease.ParentSection.InferiorPurlin.ToCreate;
-                chkCommonPurlin.Checked = crease.IsComponentUsed(RoofComponentType.CommonPurlin);
+                chkCommonPurlin.Checked = crease.IsComponentUsed(RoofComponentType.CentrePurlin);
                 chkRidgePurlin.Checked = crease.IsComponentUsed(RoofComponentType.RidgePurlin);
-                chkWithCollarBlocks.Checked = crease.IsComponentUsed(RoofComponentType.CollarBlocks);
+                chkWithCollarBlocks.Checked = crease.IsComponentUsed(RoofComponentType.CollarBoard);
                 chkWithRafter.Checked = crease.IsComponentUsed(RoofComponentType.Rafter);
 
                 chkFRafterDist.Checked = (prop.DefaultRafterDivideType == 1);
@@ -117,10 +117,10 @@ namespace Torvolio.PlugIns.RoofConstruction
                 crease.CentrePurlinHeightBE = numCommonPurlinHeightBE.Value;
                 crease.CollarBeamHeightBE = numCollarBlocksHeight.Value;
                 crease.CollarBeamOpt = getCollarBlocksPos();
-                crease.SetComponentUsed(RoofComponentType.CollarBlocks, chkWithCollarBlocks.Checked);
+                crease.SetComponentUsed(RoofComponentType.CollarBoard, chkWithCollarBlocks.Checked);
                 crease.SetComponentUsed(RoofComponentType.Rafter, chkWithRafter.Checked);
                 crease.ParentSection.InferiorPurlin.ToCreate = chkInferiorPurlin.Checked;
-                crease.SetComponentUsed(RoofComponentType.CommonPurlin, chkCommonPurlin.Checked);
+                crease.SetComponentUsed(RoofComponentType.CentrePurlin, chkCommonPurlin.Checked);
                 crease.SetComponentUsed(RoofComponentType.RidgePurlin, chkRidgePurlin.Checked);
                 crease.Rafter.MaxDistance = numMaxRafterDistance.Value;
                 prop.DefaultRafterDivideType = chkFRafterDist.Checked ? 1 : 0;
@@ -136,15 +136,15 @@ namespace Torvolio.PlugIns.RoofConstruction
                         cr1.CollarBeamHeightBE = numCollarBlocksHeight.Value;
                         cr1.CollarBeamOpt = getCollarBlocksPos();
 
-                        cr1.SetComponentUsed(RoofComponentType.CollarBlocks, chkWithCollarBlocks.Checked);
+                        cr1.SetComponentUsed(RoofComponentType.CollarBoard, chkWithCollarBlocks.Checked);
                         cr1.SetComponentUsed(RoofComponentType.Rafter, chkWithRafter.Checked);
                         cr1.ParentSection.InferiorPurlin.ToCreate = chkInferiorPurlin.Checked;
-                        cr1.SetComponentUsed(RoofComponentType.CommonPurlin, chkCommonPurlin.Checked);
+                        cr1.SetComponentUsed(RoofComponentType.CentrePurlin, chkCommonPurlin.Checked);
                         cr1.Rafter.MaxDistance = numMaxRafterDistance.Value; 
                     }
                 }
 
-                result = UpdateDialogDataResult.Ok;
+                result = UpdateDialogDataResult.DataValidated;
             }
             updatingDialogData = false;
             return result;
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numMaxRafterDistance.MinValue = -1000D;
             this.numMaxRafterDistance.Name = "numMaxRafterDistance";
             this.numMaxRafterDistance.Value = ((double)(2D));
-            this.numMaxRafterDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Value;
+            this.numMaxRafterDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numMaxRafterDistance.ValueChanged += new System.EventHandler(this.numMaxRafterDistance_ValueChanged);
             // 
             // lblMaxDistance
@@ -287,7 +287,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numCollarBlocksHeight.MinValue = -1000D;
             this.numCollarBlocksHeight.Name = "numCollarHeight";
             this.numCollarBlocksHeight.Value = ((double)(2D));
-            this.numCollarBlocksHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Value;
+            this.numCollarBlocksHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numCollarBlocksHeight.ValueChanged += new System.EventHandler(this.UpdateDialogPage);
             // 
             // optLeft
@@ -357,7 +357,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numCommonPurlinHeightBE.MinValue = -1000D;
             this.numCommonPurlinHeightBE.Name = "numCommonPurlinHeightBE";
             this.numCommonPurlinHeightBE.Value = ((double)(2D));
-            this.numCommonPurlinHeightBE.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Value;
+            this.numCommonPurlinHeightBE.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numCommonPurlinHeightBE.ValueChanged += new System.EventHandler(this.UpdateDialogPage);
             // 
             // chkFreeTimberCons

@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.Unchanged;
+				return UpdateDialogDataResult.NoOperation;
 
 			// The flag is raised before any editor value is set, so change handlers triggered by
 			// this method see it and stay quiet.
@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if (roofStyle == null)
 			{
 				this.updatingDialogData = false;
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
 			if (!updateDialogData)
@@ -221,14 +221,14 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 				this.numRafterWidth.Value = crease.GetWoodDimension(RoofComponentType.Rafter, false);
 				this.numRafterHeight.Value = crease.GetWoodDimension(RoofComponentType.Rafter, true);
-				this.numCollarBeamWidth.Value = crease.GetWoodDimension(RoofComponentType.Collar, false);
-				this.numCollarBeamHeight.Value = crease.GetWoodDimension(RoofComponentType.Collar, true);
+				this.numCollarBeamWidth.Value = crease.GetWoodDimension(RoofComponentType.CollarBeam, false);
+				this.numCollarBeamHeight.Value = crease.GetWoodDimension(RoofComponentType.CollarBeam, true);
 				// Size.x is shown as the width and Size.y as the height. The same mapping is used
 				// when writing back.
 				this.numInferiorPurlinWidth.Value = roofSection.InferiorPurlin.Size.x;
 				this.numInferiorPurlinHeight.Value = roofSection.InferiorPurlin.Size.y;
-				this.numCommonPurlinWidth.Value = crease.GetWoodDimension(RoofComponentType.Purlin, false);
-				this.numCommonPurlinHeight.Value = crease.GetWoodDimension(RoofComponentType.Purlin, true);
+				this.numCommonPurlinWidth.Value = crease.GetWoodDimension(RoofComponentType.CentrePurlin, false);
+				this.numCommonPurlinHeight.Value = crease.GetWoodDimension(RoofComponentType.CentrePurlin, true);
 				this.numRidgePurlinWidth.Value = crease.GetWoodDimension(RoofComponentType.RidgePurlin, false);
 				this.numRidgePurlinHeight.Value = crease.GetWoodDimension(RoofComponentType.RidgePurlin, true);
 				this.numCollarBoardHeight.Value = roofStyle.SizeValleyBoard.y;
@@ -236,7 +236,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				this.numRidgeValleyRafterWidth.Value = roofStyle.SizeHipValleyRafter.x;
 				this.numRidgeValleyRafterHeight.Value = roofStyle.SizeHipValleyRafter.y;
 				this.numKerfDepth.Value = roofStyle.DefaultKerfDepth;
-				result = UpdateDialogDataResult.FullUpdateOk;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else
 			{
@@ -273,11 +273,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 				roofStyle.StartFireUpdateDialog();
 
 				// Update the values for each crease
-				roofCrease.SetWoodDimension(RoofComponentType.Collar, false, this.numCollarBeamWidth.Value);
-				roofCrease.SetWoodDimension(RoofComponentType.Collar, true, this.numCollarBeamHeight.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.CollarBeam, false, this.numCollarBeamWidth.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.CollarBeam, true, this.numCollarBeamHeight.Value);
 
-				roofCrease.SetWoodDimension(RoofComponentType.Purlin, false, this.numCommonPurlinWidth.Value);
-				roofCrease.SetWoodDimension(RoofComponentType.Purlin, true, this.numCommonPurlinHeight.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.CentrePurlin, false, this.numCommonPurlinWidth.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.CentrePurlin, true, this.numCommonPurlinHeight.Value);
 
 				roofStyle.SizeValleyBoard.x = this.numCollarBoardWidth.Value;
 				roofStyle.SizeValleyBoard.y = this.numCollarBoardHeight.Value;
@@ -299,17 +299,17 @@ namespace Torvolio.PlugIns.RoofConstruction
 					{
 						rCrease.SetWoodDimension(RoofComponentType.Rafter, false, this.numRafterWidth.Value);
 						rCrease.SetWoodDimension(RoofComponentType.Rafter, true, this.numRafterHeight.Value);
-						rCrease.SetWoodDimension(RoofComponentType.Collar, false, this.numCollarBeamWidth.Value);
-						rCrease.SetWoodDimension(RoofComponentType.Collar, true, this.numCollarBeamHeight.Value);
-						rCrease.SetWoodDimension(RoofComponentType.Purlin, false, this.numCommonPurlinWidth.Value);
-						rCrease.SetWoodDimension(RoofComponentType.Purlin, true, this.numCommonPurlinHeight.Value);
-						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, false, this.numCollarBoardWidth.Value);
-						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, true, this.numCollarBoardHeight.Value);
+						rCrease.SetWoodDimension(RoofComponentType.CollarBeam, false, this.numCollarBeamWidth.Value);
+						rCrease.SetWoodDimension(RoofComponentType.CollarBeam, true, this.numCollarBeamHeight.Value);
+						rCrease.SetWoodDimension(RoofComponentType.CentrePurlin, false, this.numCommonPurlinWidth.Value);
+						rCrease.SetWoodDimension(RoofComponentType.CentrePurlin, true, this.numCommonPurlinHeight.Value);
+						rCrease.SetWoodDimension(RoofComponentType.CollarBoard, false, this.numCollarBoardWidth.Value);
+						rCrease.SetWoodDimension(RoofComponentType.CollarBoard, true, this.numCollarBoardHeight.Value);
 					}
 				}
 				// A write-back returns UpdateOk, while a load returns FullUpdateOk. Callers can
 				// tell the two directions apart by this result.
-				result = UpdateDialogDataResult.UpdateOk;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			// The guard is cleared only after every value is written, so the style is never

@@ -89,11 +89,12 @@ namespace Torvolio.ZenlaFen.Tests
                 user.Tick += (s, e) =>
                 {
                     foreach (Form box in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToList())
-                    { Console.Error.WriteLine("ZF3 box " + box.Text + ": " + string.Join("|", box.Controls.Cast<Control>().Select(c => c.Text))); box.Controls.OfType<Button>().First(b => b.Text == "OK").PerformClick(); }
+                        box.Controls.OfType<Button>().First(b => b.Text == "OK").PerformClick();
                 };
                 user.Start();
                 window.StartPosition = FormStartPosition.CenterScreen;
                 window.Show();
+                user.Stop();
                 System.Windows.Forms.Application.DoEvents();
                 Assert.Null(SplashScreen.SplashForm);
 
@@ -121,8 +122,7 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Same(CyApp.ActiveDocument, view.Document);
                 Assert.NotNull(view.ViewMap);
 
-                // Plug-ins that initialize put their categories in the window; a category shows its tools and the
-                // 2D graphics' Line tool starts in the new view.
+                // Plug-ins that initialize put their categories in the window; a category shows its tools.
                 UltraToolbar categories = toolbars.Toolbars["PlugIn"];
                 string[] names = categories.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption).ToArray();
                 Assert.Subset(new HashSet<string>(names), new HashSet<string> { "2D Graphics", "Stairs", "Terrain" });

@@ -45,14 +45,14 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (updatingDialogData == true) return UpdateDialogDataResult.Skipped;
+            if (updatingDialogData == true) return UpdateDialogDataResult.NoOperation;
             updatingDialogData = true;
             DormerBaseProperties dormerProperties = (Data as DormerBaseProperties);
             // The flag is cleared before every return, or every later call would be skipped.
             if (dormerProperties == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.CanceledDataError;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             UpdateDialogDataResult result;
             if (updateDialogData == false)
@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                 dormerProperties.SecRight.RoofCreases[0].Height = numEavesLevel.Value;
                 dormerProperties.SecRight.RoofCreases[0].EavesHeight = numEavesLevel.Value;
                 dormerProperties.SecLeft.RoofCreases[0].EavesHeight = numEavesLevel.Value;
-                result = UpdateDialogDataResult.DataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             }
             updatingDialogData = false;
             return result;
@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numHog.MinValue = -1000D;
             this.numHog.Name = "numHog";
             this.numHog.Value = 1D;
-            this.numHog.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numHog.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numHog.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // numEavesOverhang
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numEavesOverhang.MinValue = -1000D;
             this.numEavesOverhang.Name = "numEavesOverhang";
             this.numEavesOverhang.Value = 1D;
-            this.numEavesOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numEavesOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numEavesOverhang.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // numEavesLevel
@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numEavesLevel.MinValue = -1000D;
             this.numEavesLevel.Name = "numEavesLevel";
             this.numEavesLevel.Value = 1D;
-            this.numEavesLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numEavesLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numEavesLevel.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // lblHog

@@ -39,13 +39,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (updatingDialogData == true) return UpdateDialogDataResult.Skipped;
+            if (updatingDialogData == true) return UpdateDialogDataResult.NoOperation;
             updatingDialogData = true;
             DormerBaseProperties dormerProperties = (Data as DormerBaseProperties);
             if (dormerProperties == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.CanceledDataError;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
             UpdateDialogDataResult result;
             if (updateDialogData == false)
@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                 dormerProperties.SecLeft.RoofCreases[0].FixWidth = numWidth.Value;
                 dormerProperties.SecRight.RoofCreases[0].FixWidth = numWidth.Value;
                 dormerProperties.CappedWing = this.chkCappedWing.Checked;
-                result = UpdateDialogDataResult.DataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             }
             updatingDialogData = false;
             return result;
@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numWidth.MinValue = -1000D;
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1D;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numWidth.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // chkCappedWing

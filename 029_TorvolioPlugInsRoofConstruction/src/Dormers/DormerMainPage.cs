@@ -44,13 +44,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (updatingDialogData == true) return UpdateDialogDataResult.Skipped;
+            if (updatingDialogData == true) return UpdateDialogDataResult.NoOperation;
             updatingDialogData = true;
             DormerBaseProperties dormerProperties = (Data as DormerBaseProperties);
             if (dormerProperties == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.CanceledDataError;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             // These are always made visible, so the Visible checks below always pass once this has
@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                 this.chkWidthOnTop.Enabled = false;
                 this.numWidthTop.Enabled = false;
 
-                if (dormerProperties.Typ == eDormerTypes.Trapez || dormerProperties.Typ == eDormerTypes.Vogen)
+                if (dormerProperties.Typ == eDormerTypes.Trapezoidal || dormerProperties.Typ == eDormerTypes.Arc)
                 {
                     this.chkWidthOnTop.Enabled = true;
                     this.numWidthTop.Enabled = true;
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                         dormerProperties.SideOverhang = this.numSideOverhang.Value;
                     }
                 }
-                result = UpdateDialogDataResult.DataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             }
 
             // This runs after both directions. It clamps the top width to the full width, so a top
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numWidth.MinValue = -1000D;
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1D;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numWidth.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // label1
@@ -178,7 +178,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numDisX.MinValue = -1000D;
             this.numDisX.Name = "numDisX";
             this.numDisX.Value = 1D;
-            this.numDisX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numDisX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDisX.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // numDisY
@@ -190,7 +190,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numDisY.MinValue = -1000D;
             this.numDisY.Name = "numDisY";
             this.numDisY.Value = 1D;
-            this.numDisY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numDisY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDisY.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // label2
@@ -212,7 +212,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numWidthTop.MinValue = -1000D;
             this.numWidthTop.Name = "numWidthTop";
             this.numWidthTop.Value = 1D;
-            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numWidthTop.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // grpCommon
@@ -264,7 +264,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numSideOverhang.MinValue = -1000D;
             this.numSideOverhang.Name = "numSideOverhang";
             this.numSideOverhang.Value = 1D;
-            this.numSideOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
+            this.numSideOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numSideOverhang.ValueChanged += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // chkWidthOnTop

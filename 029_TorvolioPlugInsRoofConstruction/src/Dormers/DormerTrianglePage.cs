@@ -8,7 +8,6 @@ using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
 using Infragistics.Win.Misc;
-using Torvolio.CyPlugIn.Properties;
 using NineRays.Decompiler;
 
 
@@ -45,7 +44,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 		/// </summary>
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData) {
 			if (this.updatingDialogData == true) {
-				return UpdateDialogDataResult.NoChangesDone;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			this.updatingDialogData = true;
 			DormerBaseProperties pr = this.Data as DormerBaseProperties;
@@ -53,7 +52,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 				// Cleared before the early return, otherwise every later call would stop at the
 				// guard above.
 				this.updatingDialogData = false;
-				return UpdateDialogDataResult.InputDataIsNull;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			UpdateDialogDataResult result;
 			if (updateDialogData == false) {
@@ -61,12 +60,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 				// needs at least one crease per side.
 				this.numGradientLeft.Value = pr.SecLeft.RoofCreases[0].Pitch;
 				this.numGradientRight.Value = pr.SecRight.RoofCreases[0].Pitch;
-				result = UpdateDialogDataResult.DataDisplayed;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			else {
 				pr.SecLeft.RoofCreases[0].Pitch = this.numGradientLeft.Value;
 				pr.SecRight.RoofCreases[0].Pitch = this.numGradientRight.Value;
-				result = UpdateDialogDataResult.DataChanged;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			this.updatingDialogData = false;
 			return result;
@@ -94,7 +93,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 			this.numGradientLeft.MinValue = -1000.0;
 			this.numGradientLeft.Name = "numGradientLeft";
 			this.numGradientLeft.Value = 1.0;
-			this.numGradientLeft.ValueType = NumericValueType.Double;
+			this.numGradientLeft.ValueType = NumericValueType.Common;
 			this.numGradientLeft.Leave += new EventHandler(this.numGradient_Leave);
 			resources.ApplyResources(this.label2, "label2");
 			this.label2.Name = "label2";
@@ -105,7 +104,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 			this.numGradientRight.MinValue = -1000.0;
 			this.numGradientRight.Name = "numGradientRight";
 			this.numGradientRight.Value = 1.0;
-			this.numGradientRight.ValueType = NumericValueType.Double;
+			this.numGradientRight.ValueType = NumericValueType.Common;
 			this.numGradientRight.Leave += new EventHandler(this.numGradient_Leave);
 			this.grpCommon.Controls.Add(this.numGradientLeft);
 			this.grpCommon.Controls.Add(this.label1);

@@ -9,7 +9,6 @@ using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyPlugIn.Properties;
 using Infragistics.Win.UltraWinEditors;
 using Torvolio.PrilaZo;
 using NineRays.Decompiler;
@@ -57,14 +56,14 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 		/// </summary>
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData) {
 			if (this.updatingDialogData == true) {
-				return UpdateDialogDataResult.NoChangesDone;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			DormerBaseProperties pr = this.Data as DormerBaseProperties;
 			if (pr == null) {
-				return UpdateDialogDataResult.InputDataIsNull;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			this.updatingDialogData = true;
-			UpdateDialogDataResult result = UpdateDialogDataResult.DataDisplayed;
+			UpdateDialogDataResult result = UpdateDialogDataResult.DialogUpdated;
 			// Any exception is logged and swallowed. The result then stays DataDisplayed, even in
 			// write mode.
 			try {
@@ -86,10 +85,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 						// Any other supporting point type leaves the current option selection
 						// unchanged.
 						switch (pr.SecFront.WallInfo.SupportingPointType) {
-							case eSupportingPoint.OuterCorner:
+							case eSupportingPoint.OnCeiling:
 								this.optSupportingType.CheckedIndex = 0;
 								break;
-							case eSupportingPoint.InnerCorner:
+							case eSupportingPoint.OnRafters:
 								this.optSupportingType.CheckedIndex = 1;
 								break;
 						}
@@ -124,13 +123,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 					// supporting point type as it is.
 					switch (this.optSupportingType.CheckedIndex) {
 						case 0:
-							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OuterCorner;
+							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OnCeiling;
 							break;
 						case 1:
-							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.InnerCorner;
+							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OnRafters;
 							break;
 					}
-					result = UpdateDialogDataResult.DataChanged;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 			}
 			catch (Exception ex) {

@@ -68,13 +68,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			// Guards against re-entry when setting control values raises change events.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.ParamsEqual;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			
 			var props = Data as BaseRoofWindowProperties;
 			if (props == null)
 			{
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataTypeInvalid;
 			}
 
             var parent = props.Parent as BaseObject;
@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
                 props.RevealTopHorizontal = chkAlwaysHorizontal.Checked;
                 props.RevealBottomVertical = chkAlwaysVertical.Checked;
 				
-				result = UpdateDialogDataResult.ParamsAssigned;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
                 chkAlwaysHorizontal.Checked = props.RevealTopHorizontal;
                 chkAlwaysVertical.Checked = props.RevealBottomVertical;
 				
-				result = UpdateDialogDataResult.ParamsRetrieved;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			// Control enabling follows the property values, so it runs after either direction of
 			// transfer.
@@ -175,12 +175,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 		private void UpdateSubControlsState(BaseRoofWindowProperties props, BaseRoofWindowProperties.RevealSide side)
 		{
 		    // Update the controls with the current values
-			edtParapetHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.eParapet;
-			edtClearanceHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.eClearance;
+			edtParapetHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.FixedParapet;
+			edtClearanceHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.FixedClearance;
 			// The angle is editable only for a free reveal on the selected side.
 			edtRevealAngle.Enabled = props.RevealTypes[(int)side] == (int)BaseRoofWindowProperties.RevealType.eRevealFree;
-			chkAlwaysHorizontal.Enabled = side == BaseRoofWindowProperties.RevealSide.eTop;
-		    chkAlwaysVertical.Enabled = side == BaseRoofWindowProperties.RevealSide.eBottom;
+			chkAlwaysHorizontal.Enabled = side == BaseRoofWindowProperties.RevealSide.Top;
+		    chkAlwaysVertical.Enabled = side == BaseRoofWindowProperties.RevealSide.Bottom;
 		}
 
 		#endregion
@@ -263,7 +263,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtClearanceHeight, "edtClearanceHeight");
             this.edtClearanceHeight.Name = "edtClearanceHeight";
             this.edtClearanceHeight.Value = 1D;
-            this.edtClearanceHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtClearanceHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtParapetHeight
             // 
@@ -272,7 +272,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtParapetHeight, "edtParapetHeight");
             this.edtParapetHeight.Name = "edtParapetHeight";
             this.edtParapetHeight.Value = 1D;
-            this.edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtHeight
             // 
@@ -281,7 +281,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtHeight, "edtHeight");
             this.edtHeight.Name = "edtHeight";
             this.edtHeight.Value = 1D;
-            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtWidth
             // 
@@ -290,7 +290,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtWidth, "edtWidth");
             this.edtWidth.Name = "edtWidth";
             this.edtWidth.Value = 1D;
-            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblHeight
             // 
@@ -349,7 +349,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtRevealAngle, "numAngle");
             this.edtRevealAngle.Name = "numAngle";
             this.edtRevealAngle.Value = 1D;
-            this.edtRevealAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.AngleInDegree;
+            this.edtRevealAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
             // 
             // optRevealSide
             // 

@@ -64,12 +64,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			// Reentry guard: a call made while a transfer is running returns Cancel instead of
 			// nesting.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.Cancel;
+				return UpdateDialogDataResult.NoOperation;
 
 			// Failed is returned before the guard flag is set, so the flag is never left true on
 			// this path.
 			if (!(Data is RoofWindowRepresentationProperties))
-				return UpdateDialogDataResult.Failed;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			// No values are copied here in either direction; the method only reports Ok when
 			// writing back and DataToControlsTransferred when loading.
@@ -77,11 +77,11 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			UpdateDialogDataResult result;
 			if (updateDialogData)
 			{
-				result = UpdateDialogDataResult.Ok;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
-				result = UpdateDialogDataResult.DataToControlsTransferred;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 
 			// Must be reset on every path that set it, or all later calls would return Cancel.

@@ -12,7 +12,6 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.PrilaZo;
-using Torvolio.CyCore.Tools.Relative;
 using Torvolio.CyVisu.Public;
 
 namespace Torvolio.PlugIns.RoofConstruction.Openings
@@ -27,7 +26,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 		/// <param name="doc"></param>
 		/// <param name="foil"></param>
 		public RoofWindowTool(Document doc, BFoil foil)
-			: base( doc, foil, ResourceHelper.GetString("strRoofWindow"), null, ExclusiveMode.SelectRequested, 1)
+			: base( doc, foil, ResourceHelper.GetString("strRoofWindow"), null, ExclusiveMode.Exclusive, 1)
 		{
 			this.adjustAtObjectFlags = SnapOnObjectFlags.Openings;
 		}
@@ -144,7 +143,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			base.TransferPoint(point);
 
 			if ((InsertionRoofCrease == null) || !ValidPosition)
-				return Result.Ok;
+				return Result.GoOn;
 
 			// View managers are paused during insertion and re-enabled in finally only if this
 			// call disabled them.
@@ -153,7 +152,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			{
 				BaseRoofWindow roofWindow = cursoringObject.Clone() as BaseRoofWindow;
 				if (roofWindow == null)
-					return Result.Error;
+					return Result.Abort;
 
 				// no invokation of AECElement.OnInsert is needed, since no new ElementGeometry is created...
 				roofWindow.SetInsertionParent(null);
@@ -185,7 +184,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 					document.EnableAllViewMans(true);
 			}
 
-			return Result.Ok;
+			return Result.GoOn;
 		}
 		#endregion
 	}

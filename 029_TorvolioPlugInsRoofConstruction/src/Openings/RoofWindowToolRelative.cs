@@ -1,6 +1,5 @@
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Tools.Relative;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo3D;
@@ -44,7 +43,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
         {
             // A NewOperation result from the nested tool moves on to step 1, so the next point is
             // placed as a window.
-            if (result == Result.NewOperation)
+            if (result == Result.Point)
                 this.step = 1;
 
             base.OnDataReceived(result);
@@ -118,10 +117,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
                     // by the else branch.
                     this.step = 1;
 
-                    return Result.Ok;
+                    return Result.GoOn;
                 }
                 else
-                    return Result.Cancel;
+                    return Result.Abort;
             }
             else
             {

@@ -17,6 +17,8 @@ using System.Collections.Generic;
 using System.IO;
 using System.Windows.Forms;
 using BBox3 = Torvolio.CyMath.Geo3D.BBox3;
+using CyUtil = Torvolio.PrilaZo;
+using CyAEC = Torvolio.CaltaRa;
 
 namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 {
@@ -40,7 +42,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         #region "Construction and initialization"
 
         public PanelMatrixTool(Document doc, BFoil foil) :
-            base(doc, foil, CyAEC.ResourceHelper.GetString("strSolarPanelPlural"), null, ExclusiveMode.Off, 1)
+            base(doc, foil, CyAEC.ResourceHelper.GetString("strSolarPanelPlural"), null, ExclusiveMode.Nestable, 1)
         {
             // Settings saved by the user win over the preset. If neither category exists, the
             // field defaults stay: 5 by 3 panels, zero gaps and clipping on.
@@ -338,11 +340,11 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             base.TransferPoint(point);
 
             if (InsertionRoofCrease == null || !ValidPosition)
-                return Result.Next;
+                return Result.GoOn;
 
             BaseSolarPanel panel = cursoringObject as BaseSolarPanel;
             if (panel == null)
-                return Result.InternalError;
+                return Result.Abort;
 
             // Redraws are held back during the batch insert. The finally block re-enables them
             // only if this call disabled them.
@@ -396,7 +398,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                             // Returning here still runs the finally block, so views are
                             // re-enabled.
                             if (clone == null)
-                                return Result.InternalError;
+                                return Result.Abort;
 
                             clone.SetInsertionParent(null);
                             clone.AutoValidateRoofCrease = true;
@@ -418,8 +420,8 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 }
 
                 // All panels from one click form a single undo step.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.None, undoText);
-                document.Insert(objects, InsertionRoofCrease.ParentRoofElement.Foil, Document.UndoMode.AddToParent);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, undoText);
+                document.Insert(objects, InsertionRoofCrease.ParentRoofElement.Foil, Document.UndoMode.CreateItem);
                 document.DocUndoManager.CloseEntry();
 
                 document.ViewManInsert(InsertionRoofCrease.ParentRoofElement);
@@ -439,7 +441,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 if (enableViewMan)
                     document.EnableAllViewMans();
             }
-            return Result.Next;
+            return Result.GoOn;
         }
 
         public override void OnDeactivate(Result result)

@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtDepth.LabelWidth = 24;
 			resources.ApplyResources(this.edtDepth, "edtDepth");
 			this.edtDepth.Name = "edtDepth";
-			this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
+			this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// edtHeight
 			// 
@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtHeight.LabelWidth = 24;
 			resources.ApplyResources(this.edtHeight, "edtHeight");
 			this.edtHeight.Name = "edtHeight";
-			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
+			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// edtWidth
 			// 
@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtWidth.LabelWidth = 24;
 			resources.ApplyResources(this.edtWidth, "edtWidth");
 			this.edtWidth.Name = "edtWidth";
-			this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
+			this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblHeight
 			// 
@@ -324,7 +324,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtDepthOffset.LabelWidth = 24;
 			resources.ApplyResources(this.edtDepthOffset, "edtDepthOffset");
 			this.edtDepthOffset.Name = "edtDepthOffset";
-			this.edtDepthOffset.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
+			this.edtDepthOffset.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblPositionType
 			// 
@@ -371,11 +371,11 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			// Setting controls below raises change events that call back here; this flag stops
 			// that re-entry.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.CancelledOrNoData;
+				return UpdateDialogDataResult.NoOperation;
 			
 			BaseSolarPanelProperties properties = this.Data as BaseSolarPanelProperties;
 			if (properties == null)
-				return UpdateDialogDataResult.NoData;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
 			int positionType = this.cboPositionType.SelectedIndex;
@@ -397,7 +397,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 				properties.PositionType			= (BaseSolarPanelProperties.RoofPanelPositionType)positionType;
 				properties.DepthOffset			= this.edtDepthOffset.Value;
 				properties.PeakPower			= this.numPeakPower.Value;
-				result = UpdateDialogDataResult.OK;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -408,12 +408,12 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 				this.cboPositionType.SelectedIndex = (int)properties.PositionType;
 				this.edtDepthOffset.Value		= properties.DepthOffset;
 				this.numPeakPower.Value			= properties.PeakPower;
-				result = UpdateDialogDataResult.Synchronized;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 
 			// Peak power only applies to PV panels, so it is greyed out for other panel types.
-			this.lblPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.PV;
-			this.numPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.PV;
+			this.lblPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule;
+			this.numPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule;
 			
 			// When the offset comes from outside, the page must not edit it.
 			this.lblDepthOffset.Enabled = !properties.IsExternalOffset;

@@ -124,22 +124,22 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         {
             // Guards against re-entry while the page is being synchronised.
             if (updatingDialogData)
-                return UpdateDialogDataResult.CancelledOrNoData;
+                return UpdateDialogDataResult.NoOperation;
 
 			RoofPanelRepresentationProperties manProperties = this.Data as RoofPanelRepresentationProperties;
             if (manProperties == null)
-                return UpdateDialogDataResult.NoData;
+                return UpdateDialogDataResult.DataTypeInvalid;
             updatingDialogData = true;
             UpdateDialogDataResult result;
             // Both directions only report a result; the values are shared through the previews, so
             // there is nothing to copy.
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.OK;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
-                result = UpdateDialogDataResult.Synchronized;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
 
             updatingDialogData = false;

@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             cursoringObject.AutoValidateRoofCrease = false;
             this.cursoringObject = cursoringObject;
             // Toggle offsets cover every modification except the X and Y moves.
-            cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.AnyMod & ~(Modifications.eModX | Modifications.eModY));
+            cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.AnyMod & ~(Modifications.MoveX | Modifications.MoveY));
             
             // Create the cursor
             var cursor = new SolarPanelCursor(this);
@@ -182,7 +182,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             {
                 // Clicks outside a valid crease are ignored but still reported as success so the
                 // tool keeps running.
-                return Result.Success;
+                return Result.GoOn;
             }
 
             // Error reporting during this insertion may add layout objects
@@ -194,7 +194,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 var roofPanel = cursoringObject.Clone() as BaseSolarPanel;
                 if (roofPanel == null)
                 {
-                    return Result.CancelTransfer;
+                    return Result.Abort;
                 }
 
                 // The clone gets no insertion parent here; it is attached to the roof element
@@ -240,7 +240,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 }
             }
 
-            return Result.Success;
+            return Result.GoOn;
         }
     }
 }

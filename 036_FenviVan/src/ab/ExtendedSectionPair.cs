@@ -126,7 +126,7 @@ namespace ab
         /// Builds purlin pairs from the roof surfaces of both sections and all extra sections,
         /// expressed in the frame of section 1's reference edge.
         /// </summary>
-        public override FenviVan.MelvaTix.IxreTia.CreasePieceArray RafterComputeAxisArray()
+        public FenviVan.MelvaTix.IxreTia.CreasePieceArray RafterComputeAxisArray()
         {
             var l1 = mSec1.SectionProperties.Data.ReferenceEdge;
             var l2 = mSec2.SectionProperties.Data.ReferenceEdge;
@@ -167,7 +167,7 @@ namespace ab
             }
 
             var l1v = Torvolio.CyMath.Vector3.Normalize(new Torvolio.CyMath.Vector3 (l1.p2 - l1.p1));
-            foreach (F rp in rPairs)
+            foreach (FenviVan.MelvaTix.IxreTia.InversionPosPoint rp in rPairs)
             {
                 // Entries without a pair give no result and are dropped.
                 if (rp.mPair == null)

@@ -21,7 +21,8 @@ namespace Infragistics.Win.UltraWinToolbars
         public StateButtonTool(string key) : base(key) { }
         public StateButtonTool(string key, string optionSetKey) : base(key) { this.optionSetKey = optionSetKey; }
 
-        /// <summary>Checked state, kept on the root tool; setting it raises ToolClick like a click does.</summary>
+        /// <summary>Checked state, kept on the root tool; setting it raises ToolClick like a click does, except while
+        /// the manager is between BeginUpdate and EndUpdate (the window changes check states in such a bracket).</summary>
         public bool Checked
         {
             get { return ((StateButtonTool)RootOrSelf).isChecked; }
@@ -29,7 +30,7 @@ namespace Infragistics.Win.UltraWinToolbars
             {
                 if (Checked == value) return;
                 SetChecked(value);
-                RaiseToolClick();
+                if (manager == null || !manager.IsUpdating) RaiseToolClick();
             }
         }
 

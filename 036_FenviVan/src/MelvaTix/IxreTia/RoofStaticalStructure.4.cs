@@ -45,7 +45,7 @@ namespace FenviVan.MelvaTix.IxreTia
             double levelZ = crease.ParentRoofShape.GetLevelZ();
             // The crease frame is lowered by the roof level, so local z = 0 is measured from the
             // roof level and not from global zero.
-            Matrix34 rootMatrix = BaseBeamArea.apx(crease) * Matrix34.Translation(0, 0, -levelZ);
+            Matrix34 rootMatrix = BaseBeamArea.GetCreaseMatrix(crease) * Matrix34.Translation(0, 0, -levelZ);
             Matrix34 inverse = Matrix34.Invert(rootMatrix);
             double dz = 0.0001;
             RayXYZArray arrayXYZ = new RayXYZArray();

@@ -488,7 +488,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 // The plane is built from the crease frame, with its local Z as the plane normal.
                 PlanePN pl = new PlanePN(csMat.Origin, csMat.MultNormalNotNormalize(new  Vector3(0, 0, 1)));
 
-                Poly2 roofSur = RoofSurfaceListData.ayv(roofSurface);
+                Poly2 roofSur = RoofSurfaceListData.ConvertPoly3ToPoly2(roofSurface);
                 PlanePN plRung = pl;
                 // A rung can be inclined against the crease plane, so its own polygon normal is
                 // used when that normal is usable, meaning longer than 0.0001.
@@ -553,7 +553,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 Poly2List holeList = new Poly2List();
                                 foreach (Poly3 holeSurface in roofSurface.Holes)
                                 {
-                                    Poly2 poly2Hole = RoofSurfaceListData.ayv((CyRoofSurface)holeSurface);
+                                    Poly2 poly2Hole = RoofSurfaceListData.ConvertPoly3ToPoly2((CyRoofSurface)holeSurface);
                                     if (poly2Hole != null && poly2Hole.Points.Count > 2)
                                     {
                                         holeList.Add(poly2Hole);
