@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			}
 			else
 			{
-				InitializePage();
+				InitializeComponent();
 			}
 
 		}
@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			base.PostInitialize();
 
-			InitializePage();
+			InitializeComponent();
 		}
 
 		#endregion Constructor/destructor

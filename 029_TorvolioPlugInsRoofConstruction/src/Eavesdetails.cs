@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			}
 			else
 			{
-				InitializeControls();
+				InitializeComponent();
 			}
 		}
  
@@ -544,7 +544,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			base.PostInitialize ();
 			// This builds the controls that the constructor skipped when it was called with
 			// preInitialize.
-			InitializeControls();
+			InitializeComponent();
 		}
 
 		private void OptHeadVisibleCheckedChanged(object sender, System.EventArgs e)

@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             else
             {
-                InitializeRoofSectionPage();
+                InitializeComponent();
             }
 		}
 
@@ -563,7 +563,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         public override void PostInitialize()
         {
             base.PostInitialize(); 
-            this.InitializeRoofSectionPage();
+            this.InitializeComponent();
         }
         #endregion
     }

@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			}
 			else
 			{
-				InitializePage();
+				InitializeComponent();
 			}
 		}
 
@@ -382,7 +382,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		public override void PostInitialize()
 		{
 			base.PostInitialize();
-			InitializePage();
+			InitializeComponent();
 		}
 
 		private void picDefault_Click(object sender, EventArgs e)

@@ -68,7 +68,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				this.preInitText = rm.GetString("$this.Text");
 			}
 			else
-				InitializeComponent();
+				InitializeLayout();
 		}
 
 		#endregion //Constructors
@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// This builds the controls for a page created with preInitialize true. It runs after
 			// the base post-initialization, so the base page is fully set up before its child
 			// controls exist.
-			InitializeComponent();
+			InitializeLayout();
 		}
 
 		#endregion //Overrides
