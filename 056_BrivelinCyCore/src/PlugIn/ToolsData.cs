@@ -21,10 +21,11 @@ namespace Torvolio.CyCore.PlugIn
 			Button,
 			PushButton,
 			StateButton,
-			CommandButton,
+			// a push button under the older windows' names (their Command/ButtonWithoutState make a ButtonTool)
+			CommandButton = Button,
 			ButtonWithState = StateButton,
-			ButtonWithoutState = 6,
-			ToggleSingle,
+			ButtonWithoutState = Button,
+			ToggleSingle = 7,
 			Simple,
 			Popup,
 			// one kind under the names its callers give it (the window reads Menu, PopupMenu and PopUpMenu alike)
@@ -35,22 +36,26 @@ namespace Torvolio.CyCore.PlugIn
 			Submenu,
 			SubTool,
 			DropDown,
-			DropDownItem,
-			HowButton,
+			// the items of a category tool: the window looks for the checked state button among them
+			DropDownItem = StateButton,
+			HowButton = 18,
 			CustomContainer,
 			AssignedToMenu,
-			CategoryTool,
-			SpecializedTool,
+			// a popup menu whose checked state button is its selected sub tool
+			CategoryTool = PopUpMenu,
+			SpecializedTool = 22,
 			BaseObject,
-			Immediate,
-			Locking,
+			// a tool that acts at once when clicked: a push button
+			Immediate = Button,
+			Locking = 25,
 			NonLocking,
 			// a tool that waits for clicks in the view: a state button of the window
 			MouseClick = StateButton,
 			SimpleToolObject = 28,
-			TYPE_2,
+			// the terrain plug-in's object and how tools (they start drawing tools): a state button
+			TYPE_2 = StateButton,
 			/// <summary>A tool that starts tools only (it takes its right click itself).</summary>
-			ToolsOnly,
+			ToolsOnly = 30,
 			/// <summary>A tool that opens a form only (it takes its right click itself).</summary>
 			FormOnly
 		}
