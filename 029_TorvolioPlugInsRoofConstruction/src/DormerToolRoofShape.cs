@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.RoofConstruction
           case 1:
             // The section is picked at the stored mouse-down screen point, not at the transferred
             // point, so the same view and pixel decide the hit.
-            this.mCurrentSection = this.PickRoofSection(this.mDownViewMap, this.mDownPoint, out this.mPickPoint);
+            this.mCurrentSection = this.PickRoofSection(this.mDownViewMap, this.mDownPoint, ref this.mPickPoint);
             if (this.mCurrentSection != null)
             {
               // Positions are kept in the section's local frame: x runs along the reference edge,
@@ -127,12 +127,12 @@ namespace Torvolio.PlugIns.RoofConstruction
         {
           Form parent = this.CurrentViewMap.View as Form;
 
-          CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.Standard);
+          CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.None);
 
           if (DialogResult.OK == dialog.ShowDialog(parent, obj))
           {
             // DISABLE
-            bool enabledLastState = document.DisableAllViewMans(ViewManEnableToggleFlags.Both);
+            bool enabledLastState = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
             bool disabledClip = AECManager.DisableClipping();
 
             try
@@ -371,9 +371,9 @@ namespace Torvolio.PlugIns.RoofConstruction
           {
             // The old cursor must be erased before its shape changes, or stale geometry stays on
             // screen.
-            this.UpdateAllViews(ViewUpdateReason.CursorErase);
+            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
             curDorm.UpdateCursor();
-            this.UpdateAllViews(ViewUpdateReason.CursorDraw);
+            this.UpdateAllViews(ViewUpdateReason.DrawCursor);
           }
         }
         return Tool.Result.GoOn;
@@ -428,7 +428,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         switch (this.mStep)
         {
           case 1:
-            this.mCurrentSection = base.PickRoofSection(viewMap, client, out this.mPickPoint); 
+            this.mCurrentSection = base.PickRoofSection(viewMap, client, ref this.mPickPoint); 
             if (this.mCurrentSection!= null)
             {
               System.Diagnostics.Trace.WriteLine("DormerToolOnePoint.OnMouseDown: " + this.mPickPoint);
@@ -489,7 +489,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         System.Type tDormerO = typeof(BaseDormerShape);
         foreach (BaseRoofSurface surface in this.foil.BaseObjectList.OfType<BaseRoofSurface>())
         {
-          AECElement parent = surface.FindParent(tDormerO);
+          AECElement parent = (AECElement)surface.FindParent(tDormerO);
 
           // Keeps only real roof surfaces not owned by a dormer, so picks cannot land on an
           // existing dormer.
@@ -533,13 +533,13 @@ namespace Torvolio.PlugIns.RoofConstruction
     /// <param name="viewRay"></param>
     /// <param name="outInterPt"></param>
     /// <returns></returns>
-    protected override AECRoofSurface PickRoofSurface(Ray viewRay, out Vector3 outInterPt)
+    protected override AECRoofSurface PickRoofSurface(Ray viewRay, ref Vector3 outInterPt)
     {
       // The base result is overwritten; only the pick against the filtered surface buffer is
       // returned.
-      base.PickRoofSurface(viewRay, out outInterPt);
+      base.PickRoofSurface(viewRay, ref outInterPt);
 
-      return BaseRoofShape.PickRoofSurface(this.mSurfaces, viewRay, out outInterPt);
+      return BaseRoofShape.PickRoofSurface(mSurfaces, viewRay, ref outInterPt);
     }
     #endregion
 

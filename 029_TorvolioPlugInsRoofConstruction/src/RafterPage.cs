@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             else
             {
-                this.fr();
+                this.InitializeComponent();
             }
         }
 
@@ -700,7 +700,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             // The ridge type is always reset to normal here. Building a preview therefore writes
             // to the crease.
-            crease.RafterRidgeType = eRafterRidgeType.rrt_Normal;
+            crease.RafterRidgeType = eRafterRidgeType.eVertial;
             // The ridge cut is plumb, 0.25 to the right of the origin, moved left by the ridge cut
             // projection.
             double ridgeX = originX + 0.25 - crease.RafterRidgeCutProjection;
@@ -730,7 +730,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         public override void PostInitialize()
         {
             base.PostInitialize();
-            this.fr();
+            this.InitializeComponent();
         }
     }
 }

@@ -27,14 +27,14 @@ namespace Torvolio.PlugIns.RoofConstruction
         // El objeto está siendo creado para usar sus parámetros preinicializados,
         // por lo que el resto de la inicialización no debería ser ejecutada en el
         // constructor.
-        PreInitialized = true;
+        preInitialized = true;
 
         // Preinicialización de parámetros.
         System.Resources.ResourceManager resources = new System.Resources.ResourceManager(typeof(RoofCladdingPropertiesPage));
         // These resource keys must match the ones InitializeComponent applies through "$this", so
         // the reserved size and text equal the real page.
-        PreInitSize = ((System.Drawing.Size)(resources.GetObject("$this.Size")));
-        PreInitText = resources.GetString("$this.Text");
+        preInitSize = ((System.Drawing.Size)(resources.GetObject("$this.Size")));
+        preInitText = resources.GetString("$this.Text");
       }
       else
       {

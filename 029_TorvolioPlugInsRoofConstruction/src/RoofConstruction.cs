@@ -18,6 +18,7 @@ using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Export;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.UndoRedo;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
@@ -133,7 +134,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolsData.CategoryTools = new ToolsDataList();
 			ToolsData toolsData2 = new ToolsData(ResourceHelper.GetGuid("mt_RoofInsert"));
 			toolsData2.ToolName = ResourceHelper.GetString("strRoofInsert");
-			toolsData2.ToolType = ToolsData.TypeOfTool.Sub;
+			toolsData2.ToolType = ToolsData.TypeOfTool.SubTool;
 			toolsData2.ToolImageIndex = RoofConstruction.i_insertRoofShape;
 			toolsData2.ToolTipText = toolsData2.ToolName;
 			toolsData2.SubOrHowTools = new ToolsDataList();
@@ -184,7 +185,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolsData3.SubOrHowTools.Add(toolsData8);
 			ToolsData toolsData9 = new ToolsData(ResourceHelper.GetGuid("Dormers"));
 			toolsData9.ToolName = ResourceHelper.GetString("Dormers");
-			toolsData9.ToolType = ToolsData.TypeOfTool.Sub;
+			toolsData9.ToolType = ToolsData.TypeOfTool.SubTool;
 			toolsData9.ToolImageIndex = RoofConstruction.i_Dormer;
 			toolsData9.ToolTipText = toolsData9.ToolName;
 			toolsData9.SubOrHowTools = new ToolsDataList();
@@ -315,10 +316,10 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolbarToolsData.ToolbarTools = new ToolsDataList(1);
 			ToolsData toolsData26 = new ToolsData(ResourceHelper.GetGuid("CladdingOnOff"));
 			toolsData26.ToolName = ResourceHelper.GetString("strCladdingOnOff");
-			toolsData26.ToolType = ToolsData.TypeOfTool.ToggleButton;
+			toolsData26.ToolType = ToolsData.TypeOfTool.ToggleSingle;
 			toolsData26.ToolImageIndex = RoofConstruction.i_CladdingOnOff;
 			toolsData26.ToolTipText = toolsData26.ToolName;
-			toolsData26.DisplayStyle = ToolsData.ToolStyle.TticImageOnly;
+			toolsData26.DisplayStyle = ToolsData.ToolStyle.ImageOnly;
 			toolsData26.ToolClickHandler = new ToolClickEventHandler(RoofConstruction.ViewingToolOnOff);
 			toolbarToolsData.ToolbarTools.Add(toolsData26);
 			plugInHost.ToolbarAddTools(toolbarToolsData);
@@ -343,9 +344,9 @@ namespace Torvolio.PlugIns.RoofConstruction
 			plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseDormerShape), BaseDormer.WallSubType(WallLocation.Left), false));
 			plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseDormerShape), BaseDormer.WallSubType(WallLocation.Right), false));
 			BaseProperties.AddingDialogPages += RoofConstruction.Properties_AddingDialogPages;
-			PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("menuTimberList"), MenuCategories.Output, SubMenuCategories.ResultsColored, new MenuEntryEventHandler(this.OnTimberListClick), -1, null)
+			PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("menuTimberList"), MenuCategories.Output, SubMenuCategories.OutputLists, new MenuEntryEventHandler(this.OnTimberListClick), -1, null)
 			{
-				Activate = MenuEntryActivation.StaticAndDynamic
+				Activate = MenuEntryActivation.Active
 			};
 			plugInHost.MenuAddEntry(plugInMenuEntry);
 			// These specialized tool types are set only if the host knows the file type category;
@@ -896,12 +897,12 @@ namespace Torvolio.PlugIns.RoofConstruction
 			BFoil activeFoil = a_iView.ActiveFoil;
 			try
 			{
-				flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Layout);
+				flag = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 				XMLRoofImport xmlroofImport = new XMLRoofImport(a_iView.Document, a_iView.ActiveFoil);
 				if (xmlroofImport.OpenAndCreate())
 				{
 					string strText = ResourceHelper.GetString("strXML_Import_SDS");
-					flag2 = document.DocUndoManager.OpenEntry(UndoManager.UndoType.AddObject, strText);
+					flag2 = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, strText);
 					List<BaseWall> wallList = xmlroofImport.WallList;
 					if (wallList != null && wallList.Count > 0)
 					{
@@ -922,7 +923,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						// Surfaces are rebuilt and solid geometry is built before the roof is
 						// recorded for undo and inserted.
 						baseRoofShape.RebuildSurfaces(true);
-						AECEvents.FireOnInsertBaseObject(baseRoofShape, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
+						AECEvents.FireOnInsertBaseObject(baseRoofShape, new AECEventArgs(null, eAECEventArgsDescription.eNothing));
 						baseRoofShape.ConstructSolidGeometryEx(true, true);
 						document.DocUndoManager.AddElement(baseRoofShape);
 						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.None);
@@ -931,7 +932,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					if (baseRoofMergeGroup != null)
 					{
 						baseRoofMergeGroup.RebuildSurfaces(true, true);
-						AECEvents.FireOnInsertBaseObject(baseRoofMergeGroup, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
+						AECEvents.FireOnInsertBaseObject(baseRoofMergeGroup, new AECEventArgs(null, eAECEventArgsDescription.eNothing));
 						baseRoofMergeGroup.ConstructSolidGeometryEx(true);
 						document.DocUndoManager.AddElement(baseRoofMergeGroup);
 						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.None);
@@ -1094,7 +1095,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			// Types not registered with any category are skipped, so the toggle does nothing for
 			// element types whose plug-in is not loaded.
-			if (Application.Categories.FindBaseObjectTypeName(t) != null)
+			if (Application.Categories.FindCategoryByType(t) != null)
 			{
 				if (!view.ViewMap.ViewMan.ViewVisibilities.ExcludedBaseObjectTypes.Contains(t))
 				{
@@ -1149,7 +1150,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			}
 		}
 
-		private static void Window_OnCursorRequest(BaseObject sender, CursorRequestEventArgs e)
+		private static void Window_OnCursorRequest(object sender, CursorRequestEventArgs e)
 		{
 			if (sender is BaseRoofWindow)
 			{
@@ -1157,7 +1158,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			}
 		}
 
-		private static void SolarPanel_OnCursorRequest(BaseObject sender, CursorRequestEventArgs e)
+		private static void SolarPanel_OnCursorRequest(object sender, CursorRequestEventArgs e)
 		{
 			if (sender is BaseSolarPanel)
 			{
@@ -1197,7 +1198,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				basePropertiesCollList.Add(new BaseLayoutProperties(baseDormerShape2.RightWallLayoutProps));
 				// The last argument is false for paste and true when moving an existing dormer in
 				// GetTargetEvent.
-				DormerToolOneP tool = new DormerToolOneP(e.ActiveView.Document, e.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nestable, baseDormerShape2.DormerProperties.Typ, basePropertiesCollList, baseDormerShape2, false);
+				ToolDormerShapeTransfer tool = new ToolDormerShapeTransfer(e.ActiveView.Document, e.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nestable, baseDormerShape2.DormerProperties.Typ, basePropertiesCollList, baseDormerShape2, false);
 				e.ActiveView.Document.ToolStack.Push(tool, true);
 			}
 		}
@@ -1222,7 +1223,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				basePropertiesCollList.Add(new BaseLayoutProperties(baseDormerShape.RightWallLayoutProps));
 				// Uses the application's active view, not one passed in, so it assumes a view is
 				// active when a dormer is moved.
-				e.Tool = new DormerToolOneP(Application.ActiveView.Document, Application.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nestable, baseDormerShape.DormerProperties.Typ, basePropertiesCollList, baseDormerShape, true);
+				e.Tool = new ToolDormerShapeTransfer(Application.ActiveView.Document, Application.ActiveView.ActiveFoil, Resources.Strings.strDormerUndoText, null, Tool.ExclusiveMode.Nestable, baseDormerShape.DormerProperties.Typ, basePropertiesCollList, baseDormerShape, true);
 			}
 		}
 

@@ -21,7 +21,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		/// <summary>
 		/// Two-point rectangle: the start point and Points[1] are opposite corners.
 		/// </summary>
-		public RoofToolRect(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.TwoPoint)
+		public RoofToolRect(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Rectangle2Point)
 		{
 			properties = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseRoofShape), 0) as RoofShapeProperties;
 			if (properties == null)
@@ -39,16 +39,16 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if (res == Torvolio.CyCore.Tools.Tool.Result.Done)
 			{
 				// Rechteckspitzen immer in einer z-Ebene festlegen, unabhängig von der vom Fenster abgefragten z-Koordinate
-				Vector3 p2 = new Vector3(this.StartPoint);
+				Vector3 p2 = new Vector3(this.Points[0]);
 				// Each intermediate corner combines one corner's x with the other corner's y. For
 				// corners (0,0) and (5,3), p2 is (5,0) and p4 is (0,3).
 				p2.x = this.Points[1].x;
 				Vector3 p4 = new Vector3(this.Points[1]);
-				p4.x = this.StartPoint.x;
+				p4.x = this.Points[0].x;
 
 				Poly3 roofPoly = new Poly3();
 				roofPoly.Points.Clear();
-				roofPoly.Points.Add(this.StartPoint);
+				roofPoly.Points.Add(this.Points[0]);
 				roofPoly.Points.Add(p2);
 				roofPoly.Points.Add(this.Points[1]);
 				roofPoly.Points.Add(p4);

@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				Torvolio.CaltaRa.Model.BStory s = Torvolio.CaltaRa.AECManager.GetStoryFromFoil(doc,foil);
 				BaseRoofShape roof = null;
-				AECEventArgs ae2 = new AECEventArgs(null, eAECEventArgsDescription.AECREBARPROMPTALLOWED);
+				AECEventArgs ae2 = new AECEventArgs(null, eAECEventArgsDescription.eNothing);
 				// The event asks whether an extended roof variant is available. Any returned data
 				// selects the extended shape class.
 				AECEvents.FireOnInsertBaseObject("CreateAndInsertRoof.CheckRoofConsExPlugin", ae2);
@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				{
 					// View updates are suspended during the rebuild and insertion. The finally
 					// block re-enables them only if this call disabled them.
-					unlockViewManEvents = doc.DisableAllViewMans(ViewManEnableToggleFlags.IgnoreIsValidMode);
+					unlockViewManEvents = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
 					// Materials chosen in the dialog become the defaults for the next roof.
 					defaultProperties.Materials.CopyValuesFrom(roof.RoofProps.Materials);
@@ -73,7 +73,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					roof.RebuildSurfaces(true);
 
 					// Fire baseobject inserted event
-					AECEvents.FireOnInsertBaseObject(roof, new AECEventArgs(null, eAECEventArgsDescription.AECINSERTED));
+					AECEvents.FireOnInsertBaseObject(roof, new AECEventArgs(null, eAECEventArgsDescription.eNothing));
 
 					// Solid geometry is built before the roof is added to the storey and to the
 					// document. With no storey found, the roof is only inserted into the document.

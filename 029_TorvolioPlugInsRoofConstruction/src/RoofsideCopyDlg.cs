@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             // 
             resources.ApplyResources(this.m_Sketchdynamic, "sketchDynamic");
             this.m_Sketchdynamic.BackColor = System.Drawing.Color.White;
-            this.m_Sketchdynamic.DecimalPlaces = ((uint)(0u));
+            this.m_Sketchdynamic.DecimalPlaces = 0;
             this.m_Sketchdynamic.Name = "sketchDynamic";
             this.m_Sketchdynamic.VirtualSize = new System.Drawing.Size(680, 432);
             this.m_Sketchdynamic.WorldHeight = ((double)(1));

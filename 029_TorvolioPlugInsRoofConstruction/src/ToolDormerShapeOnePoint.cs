@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.RoofConstruction
           BaseRoofSurface surface = baseObject as BaseRoofSurface;
           if (surface != null)
           {
-            AECElement parent = surface.FindParent(tDormerO);
+            AECElement parent = (AECElement)surface.FindParent(tDormerO);
             // Surfaces that belong to a dormer or have no roof surface are left out, so picking
             // ignores dormers already placed.
             if (((parent == null) && (surface.RoofSurface != null)))
@@ -106,11 +106,11 @@ namespace Torvolio.PlugIns.RoofConstruction
     /// <param name="viewRay"></param>
     /// <param name="outInterPt"></param>
     /// <returns></returns>
-    protected override AECRoofSurface PickRoofSurface(Ray viewRay, out Vector3 outInterPt)
+    protected override AECRoofSurface PickRoofSurface(Ray viewRay, ref Vector3 outInterPt)
     {
       // The out value from the base call is replaced by the filtered pick on the next line.
-      base.PickRoofSurface(viewRay, out outInterPt);
-      return BaseRoofShape.PickRoofSurface(this.mSurfaces, viewRay, out outInterPt);
+      base.PickRoofSurface(viewRay, ref outInterPt);
+      return BaseRoofShape.PickRoofSurface(mSurfaces, viewRay, ref outInterPt);
     }
 
 

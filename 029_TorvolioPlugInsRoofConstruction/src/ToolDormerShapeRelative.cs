@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             else
             {
-                base.Document.UpdateAllViews(ViewUpdateReason.TOOLCHANGED, currentViewMap);
+                base.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, currentViewMap);
                 base.Document.ToolStack.Pop(Result.Abort);
             }
         }
@@ -100,7 +100,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 IViewMapGeo viewMapGeo2 = view.ViewMap as IViewMapGeo;
                 cursor.Clear3D(viewMapGeo2);
             }
-            UpdateAllViews(ViewUpdateReason.STANDARD);
+            UpdateAllViews(ViewUpdateReason.InvalidateView);
             Vector3 point2 = null;
             // The section is picked again on each move so that TransferPoint works on the section
             // under the relative point.
@@ -128,10 +128,10 @@ namespace Torvolio.PlugIns.RoofConstruction
                 basePropertiesCollList.Add(DormerProps);
                 basePropertiesCollList.AddRange(base.WallProps);
                 basePropertiesCollList.AddRange(base.LayoutProps);
-                Torvolio.CaltaRa.Elements.BaseDormer baseDormer = NewDormer(vector, mCurrentSection, basePropertiesCollList, isCursorDormer: false);
+                Torvolio.CaltaRa.Elements.BaseDormer baseDormer = NewDormer(vector, mCurrentSection, basePropertiesCollList, cursorring: false);
                 if (baseDormer != null)
                 {
-                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.Modal | DialogCreateFlags.ShowTree);
+                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.None | DialogCreateFlags.None);
                     if (curDlg.ShowDialog(base.CurrentViewMap.View as Form, baseDormer) == DialogResult.OK)
                     {
                         bool viewMansDisabled = document.DisableAllViewMans(Torvolio.CyCore.ViewMan.DefaultViewManUpdateFlags);
@@ -160,7 +160,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                             Torvolio.CaltaRa.AECManager.UpdateClipping(document);
                             if (viewMansDisabled)
                             {
-                                document.EnableAllViewMans(bUpdate: true);
+                                document.EnableAllViewMans(immediateUpdate: true);
                             }
                         }
                     }

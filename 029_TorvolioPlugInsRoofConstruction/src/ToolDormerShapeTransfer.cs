@@ -87,13 +87,13 @@ namespace Torvolio.PlugIns.RoofConstruction
                 basePropertiesCollList.Add(dormerShapeProps);
                 basePropertiesCollList.AddRange(copiedWallProps);
                 basePropertiesCollList.AddRange(copiedLayoutProps);
-                Torvolio.CaltaRa.Elements.BaseDormer baseDormer = NewDormer(vector, mCurrentSection, basePropertiesCollList, isCursorDormer: false);
+                Torvolio.CaltaRa.Elements.BaseDormer baseDormer = NewDormer(vector, mCurrentSection, basePropertiesCollList, cursorring: false);
                 if (baseDormer != null)
                 {
                     // This runs before the dialog so that the user sees and confirms heights that
                     // already match the source dormer.
                     AdjustSectionHeights(baseDormer);
-                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.Modal | DialogCreateFlags.ShowTree);
+                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.None | DialogCreateFlags.None);
                     if (curDlg.ShowDialog(base.CurrentViewMap.View as Form, baseDormer) == DialogResult.OK)
                     {
                         // View updates and clipping are paused while the roof is changed, and the
@@ -181,9 +181,9 @@ namespace Torvolio.PlugIns.RoofConstruction
                                         // The window is rotated to face the new wall's inside
                                         // direction and takes the outside normal as its reference,
                                         // so a moved copy faces the right way.
-                                        baseWindowConstruction.Transformation.RotateZ(Util.DegreesToRadians(90.0) - list[wallIndex].WallSides[WallSideType.InSide].Direction.Angle);
+                                        baseWindowConstruction.Transformation.RotateZ(Util.DegreesToRadians(90.0) - list[wallIndex].WallSides[WallSideType.Left].Direction.Angle);
                                         baseWindowConstruction.Transformation.MoveTo(windowPoint);
-                                        baseWindowConstruction.RefNormal.CopyValuesFrom(list[wallIndex].WallSides[WallSideType.OutSide].GetNormal());
+                                        baseWindowConstruction.RefNormal.CopyValuesFrom(list[wallIndex].WallSides[WallSideType.Right].GetNormal());
                                         WindowRepresentationProperties windowRepresentationProps = baseWindowConstruction.WindowRepresentationProps;
                                         BSillText bSillText = oldWindow.FindSillText();
                                         // A sill text is recreated only when the old window had
@@ -217,7 +217,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                             Torvolio.CaltaRa.AECManager.UpdateClipping(document);
                             if (viewMansDisabled)
                             {
-                                document.EnableAllViewMans(bUpdate: true);
+                                document.EnableAllViewMans(immediateUpdate: true);
                             }
                         }
                     }
@@ -261,7 +261,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             {
                 return null;
             }
-            Torvolio.CaltaRa.Elements.BaseDormer baseDormer = NewDormer(vector, pickedSection, basePropertiesCollList, isCursorDormer: true);
+            Torvolio.CaltaRa.Elements.BaseDormer baseDormer = NewDormer(vector, pickedSection, basePropertiesCollList, cursorring: true);
             AdjustSectionHeights(baseDormer);
             CyRoofStyle cyRoofStyle = new CyRoofStyle();
             baseDormer.ParentRoofTemporary?.CopyValuesTo(cyRoofStyle);

@@ -6,7 +6,6 @@ using Infragistics.Win.Misc;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa.Elements.Roof;
-using Torvolio.CaltaRa.Dimensioning.Core;
 using FenviVan.MelvaTix;
 
 namespace Torvolio.PlugIns.RoofConstruction
@@ -404,7 +403,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				updatingDialogData = true;
 
-                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
+                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
                 AECEvents.FireOnInsertBaseObject("WoodConstructionPage.ShowChkFreeTimberCons", args);
 
                 if (args.returnedData is string returnStr)
@@ -444,7 +443,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)
         {
             rafterLbl       = lblMaxDistance.Text.Clone() as string;     //记录默认档距字符串
-            rafterFDistStr  = this.ResourceHelper.GetString("strRafterFixDistance");//记录固定距离字符串
+            rafterFDistStr  = ResourceHelper.GetString("strRafterFixDistance");//记录固定距离字符串
 
             base.OnInitDialogPage(sender, e);
             UpdateDialogPage();
@@ -507,11 +506,11 @@ namespace Torvolio.PlugIns.RoofConstruction
             {
             if ((Data is RoofStyleBaseProperties rsp) && (Math.Abs(numMaxRafterDistance.Value - rsp.DefaultCrease.Rafter.MaxDistance) > 0.0001))
             {
-                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
+                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
                 AECEvents.FireOnInsertBaseObject("WoodConstructionPage.RafterDistanceChanged", args);
                 if (args.returnedData is string result && result == "CANCEL")
                 {
-                    ((CyDialogPage)this).UpdateDialogData(false);
+                    this.UpdateDialogData(false);
                     return;
                 }
             }
@@ -528,10 +527,10 @@ namespace Torvolio.PlugIns.RoofConstruction
                 {
                     if (chkFreeTimberCons.Checked)
                     {
-                        AECEventArgs argsTrue = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
+                        AECEventArgs argsTrue = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
                         AECEvents.FireOnInsertBaseObject("WoodConstructionPage.chkFreeTimberCons_TRUE", argsTrue);
                     } else {
-                        AECEventArgs argsFalse = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
+                        AECEventArgs argsFalse = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
                         AECEvents.FireOnInsertBaseObject("WoodConstructionPage.chkFreeTimberCons_FALSE", argsFalse);
                         if (argsFalse.returnedData is string result && result == "CANCEL")
                         {

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			
 			initiallyFocusedControl = edtWidth;
 			
-			catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.BuiltInElement];
+			catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.RoofWindows];
 			
 			// Set event handlers
 			edtWidth.ValueChanged += OnVisualSubParamChanged;
@@ -311,7 +311,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             // 
             // catalogFileSelector
             // 
-            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Openings;
+            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.AECElements;
             resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
             this.catalogFileSelector.Name = "catalogFileSelector";
             this.catalogFileSelector.SplitButton = false;

@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 		public RoofWindowTool(Document doc, BFoil foil)
 			: base( doc, foil, ResourceHelper.GetString("strRoofWindow"), null, ExclusiveMode.Exclusive, 1)
 		{
-			this.adjustAtObjectFlags = SnapOnObjectFlags.Openings;
+			this.adjustAtObjectFlags = SnapOnObjectFlags.Object;
 		}
 
 		/// <summary>
@@ -39,7 +39,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 		{
 			// Creates one default property set when none is registered for BaseRoofWindow, so the
 			// cursor object below always gets a non-empty list.
-			BasePropertiesCollList baseProps = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList( typeof(BaseRoofWindow), MatchStrategyFollowing.Dependend );
+			BasePropertiesCollList baseProps = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList( typeof(BaseRoofWindow) );
 			if( baseProps.Count == 0 )
 				baseProps.Add( new BaseRoofWindowProperties() );
 
@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			// the inserted clone turns this check on.
 			cursorObj.AutoValidateRoofCrease = false ;
 			this.cursoringObject = cursorObj;
-			cursorObj.AddToggleOffsets(this.toggleOffsets, Modifications.Offsets);
+			cursorObj.AddToggleOffsets(this.toggleOffsets, Modifications.All);
 
             this.cursor = new RoofWindowCursor( this );
 			this.cursor.Cursor3D = cursorObj.GetVisualizationObject();
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			if ((InsertionRoofCrease == null) || !this.ValidPosition)
 			{
 				wc.Lines3DClear();
-				wc.TypeOfCursor = CursorStandard.CursorType.NoDraw;
+				wc.TypeOfCursor = CursorStandard.CursorType.None;
 
 				if (InsertionRoofCrease != null)
 					FormCursor = Cursors.No;
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 					oplist.Rotate(Vector3.zeroVector, Vector3.unitZ, opening.RefNormalRotationZ);
 				}
 
-				wc.TypeOfCursor = CursorStandard.CursorType.Normal;
+				wc.TypeOfCursor = CursorStandard.CursorType.CrossWire;
 				wc.Lines3DClear();
 
 				if (oplist != null)
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 
 			// View managers are paused during insertion and re-enabled in finally only if this
 			// call disabled them.
-			bool restoreViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.Opening);
+			bool restoreViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 			try
 			{
 				BaseRoofWindow roofWindow = cursoringObject.Clone() as BaseRoofWindow;

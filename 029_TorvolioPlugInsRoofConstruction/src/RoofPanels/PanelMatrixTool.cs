@@ -106,9 +106,9 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                     if (sizeUpdate && extends != null && !extends.x.NearZero() && !extends.z.NearZero())
                     {
                         // x, y is top plane
-                        props.Width = extends.x.Round(4);
-                        props.Height = extends.y.Round(4);
-                        props.Depth = extends.z.Round(4);
+                        props.Width = Math.Round(extends.x, 4);
+                        props.Height = Math.Round(extends.y, 4);
+                        props.Depth = Math.Round(extends.z, 4);
                     }
 
                     BaseRoofPanelContour refProps = BaseRoofPanel.ReadRoofPanelChunkFromSceneNode(sn);
@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 }
             }
 
-            BaseSolarPanel panel = new BaseSolarPanel(document, null, null, Vector3.zeroVector, properties);
+            BaseSolarPanel panel = new BaseSolarPanel(document, null, null, Vector3.zeroVector, properties, true);
             // The preview panel skips crease validation. Each placed clone turns it back on.
             panel.AutoValidateRoofCrease = false;
 
@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             if (InsertionRoofCrease == null || !ValidPosition)
             {
                 cursor.Lines3DClear();
-                cursor.TypeOfCursor = CursorStandard.CursorType.Shown;
+                cursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
                 if (InsertionRoofCrease != null)
                     FormCursor = Cursors.No;
                 else
@@ -226,7 +226,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                         bbox.Rotate(Vector3.zeroVector, Vector3.unitX, rotXY);
                         bbox.Rotate(Vector3.zeroVector, Vector3.unitZ, rotZ);
 
-                        matrixState.SetValid(x, y, bbox);
+                        matrixState.SetPanel(x, y, bbox);
                     }
                 }
             }
@@ -235,7 +235,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             polys.Rotate(Vector3.zeroVector, Vector3.unitX, rotXY);
             polys.Rotate(Vector3.zeroVector, Vector3.unitZ, rotZ);
 
-            cursor.TypeOfCursor = CursorStandard.CursorType.Alpha;
+            cursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
             cursor.Lines3DClear();
             cursor.Lines3DAddPolys(polys);
         }
@@ -318,10 +318,10 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         /// </summary>
         internal void UpdateAllViews()
         {
-            UpdateAllViews(ViewUpdateReason.Modified);
+            UpdateAllViews(ViewUpdateReason.InvalidateView);
             UpdateCursor(null);
             UpdateCursor3D();
-            UpdateAllViews(ViewUpdateReason.Options);
+            UpdateAllViews(ViewUpdateReason.InvalidateView);
         }
 
         public override Result Finish(bool aborted)
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 
             // Redraws are held back during the batch insert. The finally block re-enables them
             // only if this call disabled them.
-            bool enableViewMan = document.DisableAllViewMans(ViewManEnableToggleFlags.RedrawViews);
+            bool enableViewMan = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
             try
             {
                 // The roof is taken out of the views while children are added, and put back after
@@ -363,7 +363,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 // Cells that UpdateState marks false for this click point and these crease
                 // surfaces are skipped below.
                 if (clipAtCrease && matrixState != null)
-                    matrixState.UpdateState(point, InsertionRoofCrease.GetSurfaces());
+                    matrixState.SubstractPanel(point, InsertionRoofCrease.GetSurfaces());
 
                 Vector3 localOffset = new Vector3();
                 for (int x = 0; x < countX; x++)
@@ -472,7 +472,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         /// <summary>
         /// The same key is used for loading and saving, and it is derived from this type.
         /// </summary>
-        private static readonly string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.UserClient, typeof(PanelMatrixTool));
+        private static readonly string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, typeof(PanelMatrixTool));
 
         #endregion
 

@@ -19,7 +19,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
     /// </summary>
     public class SolarPanelTool : RoofElementTool, IFileBasedTool
     {
-        public SolarPanelTool(Document doc, BFoil foil) : base(doc, foil, ResourceHelper.GetString("strSolarPanel"))
+        public SolarPanelTool(Document doc, BFoil foil) : base(doc, foil, ResourceHelper.GetString("strSolarPanel"), null, ExclusiveMode.Nestable, 1)
         {
         }
         
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             cursoringObject.AutoValidateRoofCrease = false;
             this.cursoringObject = cursoringObject;
             // Toggle offsets cover every modification except the X and Y moves.
-            cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.AnyMod & ~(Modifications.MoveX | Modifications.MoveY));
+            cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.All & ~(Modifications.MoveX | Modifications.MoveY));
             
             // Create the cursor
             var cursor = new SolarPanelCursor(this);
@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             if (this.InsertionRoofCrease == null || !ValidPosition)
             {
                 cursor.Lines3DClear();
-                cursor.TypeOfCursor = CursorStandard.CursorType.eNotPossible;
+                cursor.TypeOfCursor = CursorStandard.CursorType.None;
                 if (this.InsertionRoofCrease != null)
                 {
                     FormCursor = Cursors.No;
@@ -155,7 +155,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 polys.Rotate(Vector3.zeroVector, Vector3.unitZ, cursoringObject.RefNormalRotationZ);
             }
 
-            cursor.TypeOfCursor = CursorStandard.CursorType.eOk;
+            cursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
             cursor.Lines3DClear();
             if (polys != null)
             {
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             }
 
             // Error reporting during this insertion may add layout objects
-            var viewBlockRequiredChanged = document.DisableAllViewMans(ViewManEnableToggleFlags.eViewBlockRequired);
+            var viewBlockRequiredChanged = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
             // View managers stay disabled for the whole insertion and are re-enabled in the
             // finally block only if this call disabled them.
             try

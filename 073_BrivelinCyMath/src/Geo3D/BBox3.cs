@@ -199,6 +199,30 @@ namespace Torvolio.CyMath.Geo3D
       max.Translate(dx, dy, dz);
     }
 
+    /// <summary>
+    /// Rotates the box by angle around the axis through center; the box becomes the axis aligned
+    /// box of its eight rotated corners. An empty box stays empty.
+    /// </summary>
+    public void Rotate(Vector3 center, Vector3 axis, double angle)
+    {
+      if (min.x > max.x || min.y > max.y || min.z > max.z)
+        return;
+      Vector3[] corners = new Vector3[8];
+      for (int i = 0; i < 8; i++)
+      {
+        corners[i] = new Vector3((i & 1) == 0 ? min.x : max.x, (i & 2) == 0 ? min.y : max.y, (i & 4) == 0 ? min.z : max.z);
+        corners[i].Rotate(center, axis, angle);
+      }
+      Reset();
+      foreach (Vector3 corner in corners)
+        AddPoint(corner);
+    }
+
+    /// <summary>
+    /// Free user data; not copied and not serialized.
+    /// </summary>
+    public object Tag { get; set; }
+
     public override string ToString()
     {
       return string.Format(CultureInfo.InvariantCulture, "BBox3 {0} - {1}", min, max);

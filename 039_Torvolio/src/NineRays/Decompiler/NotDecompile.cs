@@ -4,9 +4,9 @@ namespace NineRays.Decompiler
   using System.Reflection;
 
   /// <summary>
-  /// Assembly-level marker with no state and no runtime effect.
+  /// Assembly- and class-level marker with no state and no runtime effect.
   /// </summary>
-  [AttributeUsage(System.AttributeTargets.Assembly)]
+  [AttributeUsage(System.AttributeTargets.Assembly | System.AttributeTargets.Class)]
   public class NotDecompile : System.Attribute
   {
     public NotDecompile()

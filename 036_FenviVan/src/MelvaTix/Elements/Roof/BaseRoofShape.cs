@@ -3363,7 +3363,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 if (calcStaticalStructure && ShapeProps.IsFreeTimberWork)
                 {
-                    staticalStructure.FinishStaticalStructure();
+                    staticalStructure.PlaceCncJointsAutomatic();
                     if (calcTimberDetails)
                     {
                         AECEvents.FireOnInsertBaseObject(this, new AECEventArgs(staticalStructure, eAECEventArgsDescription.eRoofStyleCncJointsAutomatic));

@@ -782,7 +782,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// create connection details
 				if (calcStaticalStructure && ShapeProps.IsFreeTimberWork)
 				{
-					rsa.AddTimberDetails();
+					rsa.PlaceCncJointsAutomatic();
 					if (calcTimberDetails)
 						AECEvents.FireOnInsertBaseObject(this, new AECEventArgs(rsa, eAECEventArgsDescription.eRoofStyleCncJointsAutomatic));
 				}
