@@ -19,8 +19,9 @@ namespace Torvolio.CyCore.PlugIn
 		{
 			Tool,
 			Button,
-			PushButton,
-			StateButton,
+			// the core's name of a push button (its select, delete, close-views and new-view tools); the window builds Button
+			PushButton = Button,
+			StateButton = 3,
 			// a push button under the older windows' names (their Command/ButtonWithoutState make a ButtonTool)
 			CommandButton = Button,
 			ButtonWithState = StateButton,
