@@ -99,6 +99,8 @@ namespace Torvolio.PlugIns.Quantities
 				PlugInMenuEntry menuEntryHelp = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"), MenuCategories.Help, SubMenuCategories.HelpPlugIn, new MenuEntryEventHandler(this.MenuHelpHandler));
 				plugInHost.MenuAddEntry(menuEntryHelp);
 			}
+
+			BaseProperties.AddedDialogPages += new AddDialogPagesEventHandler(OnAddedDialogPages);
 		}
 
 		public void Dispose()
@@ -351,6 +353,60 @@ namespace Torvolio.PlugIns.Quantities
 		private void MenuHelpHandler(IView sender, string key)
 		{
 			Help.ShowHelp(CyCore.Application.MDIForm, m_HelpFilePath, HelpNavigator.TableOfContents);
+		}
+
+		private static void OnAddedDialogPages(object sender, AddDialogPagesEventArgs e)
+		{
+			// Only apartment property dialogs get the extra page. The WoflV properties are
+			// attached to the apartment on first use.
+			ApartmentProperties dataObject = sender as ApartmentProperties;
+
+			if (dataObject != null)
+			{
+				BApartment parent = dataObject.Parent as BApartment;
+				if (parent != null)
+				{
+					ApartmentWoflVProperties props = parent.Properties.GetTypedObject(typeof(ApartmentWoflVProperties)) as ApartmentWoflVProperties;
+					if (props == null)
+					{
+						props = new ApartmentWoflVProperties();
+						parent.Properties.Add(props);
+					}
+
+					ApartmentWoflVPropertiesPage curPage = new ApartmentWoflVPropertiesPage();
+					curPage.ListImage = ResourceHelper.LoadBitmap("imgVisualizerPage32");
+					curPage.TreeImage = ResourceHelper.LoadBitmap("imgVisualizerPage16");
+					curPage.SetDataReference(props);
+					// The page goes under the given parent node if there is one; otherwise it goes
+					// at the top level of the container.
+					if (e.ParentPageNode != null)
+					{
+						e.ParentPageNode.PageNodes.Add(curPage);
+					}
+					else
+					{
+						e.PageContainer.PageNodes.Add(curPage);
+					}
+					// Pairs with OnFinishedDialogPages, which undoes the attach if the properties
+					// are still new when the dialog finishes.
+					curPage.FinishedDialogPage += new CyFinishDialogEventHandler(OnFinishedDialogPages);
+				}
+			}
+		}
+
+		private static void OnFinishedDialogPages(object sender, CyFinishDialogEventArgs e)
+		{
+			ApartmentWoflVProperties props = e.Data as ApartmentWoflVProperties;
+			// Properties still flagged as new after the dialog are removed again, so opening the
+			// page alone does not leave them on the apartment.
+			if (props != null && props.IsNew)
+			{
+				BApartment parent = props.Parent as BApartment;
+				if (parent != null)
+				{
+					parent.Properties.Remove(props);
+				}
+			}
 		}
 		#endregion
 	}
