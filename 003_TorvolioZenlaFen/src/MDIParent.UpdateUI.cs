@@ -469,6 +469,28 @@ namespace Torvolio.ZenlaFen
 		/// Activate the toolbox item
 		/// </summary>
 		/// <param name="control"></param>
+		public void ActivateToolboxItemDocViewer()
+		{
+			ActivateToolboxItem(documentViewer);
+		}
+
+		public void ShowCatalogPage()
+		{
+			ActivateToolboxItem(catalog);
+		}
+
+		public object CategoryGetToolObject(Guid guid)
+		{
+			string toolKey = guid.ToString();
+			return toolbarsManager.Tools.Exists(toolKey) ? toolbarsManager.Tools[toolKey] : null;
+		}
+
+		public void MainToolbarsManager_ActivatePluginTools(object toolObj)
+		{
+			StateButtonTool categoryTool = toolObj as StateButtonTool;
+			if (categoryTool != null) categoryTool.Checked = true;
+		}
+
 		public void ActivateToolboxItem(Control control)
 		{
 			DockableControlPane toActivate = null;

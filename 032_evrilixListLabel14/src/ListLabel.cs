@@ -2264,6 +2264,39 @@ namespace evrilix.ListLabel14
         }
 
         /// <summary>
+        /// Stored settings the forms designer sets on the component.
+        /// </summary>
+        [Browsable(false)]
+        public System.IO.Stream AutoPrinterSettingsStream { get; set; }
+
+        [Browsable(false)]
+        public System.IO.Stream AutoProjectStream { get; set; }
+
+        [LlCategory("Data")]
+        public DataBindingMode DataBindingMode { get; set; }
+
+        [LlCategory("Print")]
+        public bool DrilldownAvailable { get; set; }
+
+        [Browsable(false)]
+        public object FileRepository { get; set; }
+
+        /// <summary>
+        /// The largest number of records read from a generic data source; -1 for no limit.
+        /// </summary>
+        [LlCategory("Data")]
+        public int GenericMaximumRecordCount { get; set; } = -1;
+
+        [LlCategory("Print")]
+        public bool Printerless { get; set; }
+
+        [LlCategory("Print")]
+        public bool UseHardwareCopiesForLabels { get; set; }
+
+        [LlCategory("Data")]
+        public bool UseTableSchemaForDesignMode { get; set; }
+
+        /// <summary>
         /// Gets/sets a preview control that will serve as output target and preview.
         /// </summary>
         /// <value>Either ListLabelDocument, PrintPreviewControl or PrinterPreviewDialog.</value>

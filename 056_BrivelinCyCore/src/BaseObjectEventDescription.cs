@@ -46,5 +46,7 @@ namespace Torvolio.CyCore
 		Mutate,
 		/// <summary>Mutator targets are updated because a property of their mutator changed.</summary>
 		AutoUpdateProperty,
+		MergedFrom,
+		IsBeingCopied,
 	}
 }

@@ -100,6 +100,14 @@ namespace Torvolio.CyCore
 		}
 
 
+		/// <summary>
+		/// The plug-ins' version as a whole number: the major version of the core.
+		/// </summary>
+		public int PlugInIntVersion
+		{
+			get { return typeof(C1Version).Assembly.GetName().Version.Major; }
+		}
+
 		public int TrialDaysLeft
 		{
 			get

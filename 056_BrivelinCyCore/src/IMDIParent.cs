@@ -147,6 +147,26 @@ namespace Torvolio.CyCore
 		/// <summary>Brings the toolbox pane holding the control to the front.</summary>
 		void ActivateToolboxItem(Control control);
 
+		/// <summary>
+		/// Activates the document viewer's toolbox item.
+		/// </summary>
+		void ActivateToolboxItemDocViewer();
+
+		/// <summary>
+		/// Shows the catalog's toolbox item.
+		/// </summary>
+		void ShowCatalogPage();
+
+		/// <summary>
+		/// The window's tool object of a category or tool id; null if none.
+		/// </summary>
+		object CategoryGetToolObject(Guid guid);
+
+		/// <summary>
+		/// Activates the plug-in category whose tool object CategoryGetToolObject gave; another object does nothing.
+		/// </summary>
+		void MainToolbarsManager_ActivatePluginTools(object toolObj);
+
 		#endregion
 	}
 }

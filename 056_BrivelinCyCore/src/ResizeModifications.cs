@@ -12,6 +12,7 @@ namespace Torvolio.CyCore
 		Width = 0x01,
 		Depth = 0x02,
 		Height = 0x04,
+		lengthmove = 0x08,
 		All = Width | Depth | Height
 	}
 }

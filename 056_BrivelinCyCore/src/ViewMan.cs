@@ -33,12 +33,14 @@ namespace Torvolio.CyCore
 		{
 			this.document = source.document;
 			this.viewManGuid = source.viewManGuid;
+			this.ViewManKey = source.ViewManKey;
 			this.IsUnique = true;
 		}
 
 		protected ViewMan(SerializationInfo info, StreamingContext context)
 		{
 			this.viewManGuid = (Guid)info.GetValue("ViewManGuid", typeof(Guid));
+			this.ViewManKey = (Guid)info.GetValue("ViewManKey", typeof(Guid));
 			this.IsUnique = true;
 		}
 
@@ -76,6 +78,11 @@ namespace Torvolio.CyCore
 		{
 			get { return this.viewManGuid; }
 		}
+
+		/// <summary>
+		/// The kind key a plug-in tags the view managers it creates with, to know them again; saved with the view.
+		/// </summary>
+		public Guid ViewManKey { get; set; }
 
 		/// <summary>
 		/// The foils and kinds of objects this view manager leaves out.
@@ -265,6 +272,7 @@ namespace Torvolio.CyCore
 		public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			info.AddValue("ViewManGuid", this.viewManGuid);
+			info.AddValue("ViewManKey", this.ViewManKey);
 		}
 
 		public virtual void OnDeserialization(object sender)

@@ -24,6 +24,7 @@ namespace Torvolio.CyCore
 		Undoable = 1 << 12,
 		Update = 1 << 13,
 		Visualization = 1 << 14,
+		Elements = 1 << 15,
 		All = ~None,
 		all = ~None,
 	}

@@ -75,6 +75,10 @@ namespace FenviVan.MelvaTix
 		/// Ruft die Berechnung von ExBase auf
 		/// </summary>
 		eRoofExCreateRoofStructureTimbers,
+		/// <summary>
+		/// A listener supplies the line style of a bar's top section.
+		/// </summary>
+		ProvideTopSectionLinestyle,
 	
 	}
 }

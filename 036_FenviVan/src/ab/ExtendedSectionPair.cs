@@ -30,6 +30,49 @@ namespace ab
             mExtSections.Add(sec);
         }
         /// <summary>
+        /// The positions along section 1's reference edge where the roof surfaces (given in the edge's frame) have
+        /// corners, in world coordinates, one per position within 1 mm, in the order along the edge.
+        /// </summary>
+        private FenviVan.MelvaTix.IxreTia.InversionPosPointArray CreateSeperateVectors(Torvolio.CyMath.Matrix34 m, Torvolio.CyMath.Collections.Poly3List surfs2d)
+        {
+            var xs = new List<double>();
+            foreach (var surface in surfs2d)
+                foreach (var p in surface.Points)
+                    if (!xs.Exists(x => Math.Abs(x - p.x) < 0.001))
+                        xs.Add(p.x);
+            xs.Sort();
+            var positions = new FenviVan.MelvaTix.IxreTia.InversionPosPointArray(null);
+            foreach (var x in xs)
+                positions.Add(new FenviVan.MelvaTix.IxreTia.InversionPosPoint(m.MultPoint(new Torvolio.CyMath.Vector3(x, 0.0, 0.0))));
+            return positions;
+        }
+        /// <summary>
+        /// Adds the rafter rays of sec and gives every position lying in a rafter's plane across refSec's reference
+        /// edge a crease piece holding that rafter (as its section 1 rafter when sec is section 1, else section 2).
+        /// </summary>
+        private void RafterComputeAxisArrayOneSection(FenviVan.MelvaTix.Elements.Roof.BaseRoofSection refSec, FenviVan.MelvaTix.Elements.Roof.BaseRoofSection sec, FenviVan.MelvaTix.IxreTia.InversionPosPointArray positions, ref Torvolio.CyNcStruct.Lib3D.RayXYZArray rafterRays)
+        {
+            var sectionRays = new Torvolio.CyNcStruct.Lib3D.RayXYZArray();
+            RafterComputeAxisArrayOneSection(sec, ref sectionRays);
+            rafterRays.AddRange(sectionRays);
+            var edge = refSec.SectionProperties.Data.ReferenceEdge;
+            var dir = Torvolio.CyMath.Vector3.Normalize(edge.p2 - edge.p1);
+            foreach (RayXYZ r in sectionRays.Rays)
+            {
+                foreach (FenviVan.MelvaTix.IxreTia.InversionPosPoint position in positions)
+                {
+                    if (Math.Abs(Torvolio.CyMath.Vector3.GetLambdaPlumb(r.Org, r.Org + dir, position.mPos)) >= 0.001)
+                        continue;
+                    if (position.mPair == null)
+                        position.mPair = new FenviVan.MelvaTix.IxreTia.CreasePiece(this, r.Org, dir);
+                    if (sec == mSec1)
+                        position.mPair.mRafters1.Add(r);
+                    else
+                        position.mPair.mRafters2.Add(r);
+                }
+            }
+        }
+        /// <summary>
         /// Collects the rafter rays of currSec, then adds those of every extra section whose
         /// reference edge runs the same way as currSec's.
         /// </summary>

@@ -43,6 +43,11 @@ namespace Torvolio.CyPlugIn
 
 		void ToolbarAddTools(ToolbarToolsData toolbarToolsData);
 
+		/// <summary>
+		/// Adds a plug-in's kind of project to those the new-document dialog offers.
+		/// </summary>
+		void AddProjectStartCategorie(ProjectStartCategorie categorie);
+
 		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool);
 
 		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, CategoryToolsData.LargeImageDic largeImages);

@@ -14,6 +14,10 @@ namespace Torvolio.CyPlugIn
 		public readonly object eventTool;
 		public readonly MouseButtons button;
 		public readonly eMDIParentToolEventHandlerTyp typ;
+		/// <summary>
+		/// The handler's answer to the window, e.g. the tooltip text asked for by GetTooltip.
+		/// </summary>
+		public object resultObject;
 
 		public MDIParentToolEventHandlerArgs(object eventTool, MouseButtons button, eMDIParentToolEventHandlerTyp typ)
 		{

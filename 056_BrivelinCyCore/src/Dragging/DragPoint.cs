@@ -15,6 +15,10 @@ public class DragPoint
     insert,
     touch_point,
     change_edge_coordinates,
+    poly3Point,
+    point,
+    line,
+    close,
   };
 
   #region constructor

@@ -206,6 +206,36 @@ namespace Torvolio.CyCore.Graphics2D
 			}
 		}
 
+		/// <summary>
+		/// Explodes the symbol: each of its objects, placed by the symbol matrix, is inserted into the view map as a
+		/// base object of its own, then the symbol is removed.
+		/// </summary>
+		public void SeparateToBaseObjects(ViewMapGeo viewMap, ViewMan2D viewMan, bool createUndo)
+		{
+			Document doc = this.Document;
+			if (doc == null || viewMap == null)
+			{
+				return;
+			}
+			Document.UndoMode undoMode = createUndo ? Document.UndoMode.CreateItem : Document.UndoMode.None;
+			V2DObjectList list = new V2DObjectList(this.v2DObjects);
+			list.Transform(this.GetSymbolMatrix());
+			BaseObjectCollList parts = new BaseObjectCollList();
+			foreach (V2DObject v2dObject in list)
+			{
+				BaseObject part = v2dObject.CreateBaseObject(viewMan);
+				if (part != null)
+				{
+					parts.Add(part);
+				}
+			}
+			if (parts.Count > 0)
+			{
+				doc.InsertExclusively(parts, viewMap, undoMode);
+			}
+			doc.Remove(this, undoMode);
+		}
+
 		public override void Insert3DRep(ViewMan3D viewMan)
 		{
 		}

@@ -21,6 +21,7 @@ namespace Torvolio.CyCore.Graphics2D
 		private double height;
 		private double angle;
 		private int numSegments = Torvolio.CyMath.Geo3D.Ellipse3.DefaultSegments;
+		private bool withScaling = true;
 
 		public Filled2DProperties(Type baseObjectType, int subType, Filled2DType filled2DType)
 			: this(baseObjectType, subType, filled2DType, new LineProperties(), new FillProperties())
@@ -49,6 +50,7 @@ namespace Torvolio.CyCore.Graphics2D
 			this.height = source.height;
 			this.angle = source.angle;
 			this.numSegments = source.numSegments;
+			this.withScaling = source.withScaling;
 		}
 
 		protected Filled2DProperties(SerializationInfo info, StreamingContext context)
@@ -61,6 +63,15 @@ namespace Torvolio.CyCore.Graphics2D
 			this.height = info.GetDouble("Height");
 			this.angle = info.GetDouble("Angle");
 			this.numSegments = info.GetInt32("NumSegments");
+		}
+
+		/// <summary>
+		/// Whether the shape is scaled with the view scale, like SymbolProperties.WithScaling; not stored.
+		/// </summary>
+		public bool WithScaling
+		{
+			get { return this.withScaling; }
+			set { this.withScaling = value; }
 		}
 
 		public Filled2DType Filled2DType

@@ -312,6 +312,11 @@ namespace Torvolio.CyCore.PlugIn
 			}
 		}
 
+		public void AddProjectStartCategorie(ProjectStartCategorie categorie)
+		{
+			DocumentManager.ProjectStartCategorieList.Add(categorie);
+		}
+
 		public void ToolbarAddTools(ToolbarToolsData toolbarToolsData)
 		{
 			if (Application.MDIParent != null)

@@ -20,7 +20,8 @@ namespace Torvolio.CyCore.Tools
 			Rectangle,
 			Rectangle2Point,
 			Rotated,
-			rtCenterSize
+			rtCenterSize,
+			tConvex
 		}
 
 		protected Vector3List points;

@@ -79,6 +79,17 @@ namespace Torvolio.CyMath.Collections
     }
 
     /// <summary>
+    /// The bounding box of all polygons; empty for an empty list.
+    /// </summary>
+    public BBox2 GetBBox()
+    {
+      BBox2 box = new BBox2();
+      foreach (Poly2Ex p in this)
+        box.AddBounds(p.GetBBox());
+      return box;
+    }
+
+    /// <summary>
     /// Convex hull of the points of all contours.
     /// </summary>
     public Poly2 ConvexHull()

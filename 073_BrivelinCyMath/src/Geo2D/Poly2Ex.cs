@@ -226,6 +226,15 @@ namespace Torvolio.CyMath.Geo2D
       contours.Translate(translation.x, translation.y);
     }
 
+    /// <summary>
+    /// Reverses the point order of every contour.
+    /// </summary>
+    public void Revert()
+    {
+      foreach (Poly2 p in contours)
+        p.Revert();
+    }
+
     public void Rotate(Vector2 center, double angle)
     {
       foreach (Poly2 p in contours)
@@ -274,6 +283,23 @@ namespace Torvolio.CyMath.Geo2D
             owner = outline;
         if (owner != null)
           owner.AddHole(hole);
+      }
+      return result;
+    }
+
+    /// <summary>
+    /// The union of all polygons with holes: the resulting outlines, each with its holes.
+    /// </summary>
+    public static Poly2ExList Union(List<Poly2Ex> polys)
+    {
+      Poly2ExList result = new Poly2ExList();
+      foreach (Poly2Ex poly in polys)
+      {
+        Poly2Ex merged = new Poly2Ex();
+        foreach (Poly2Ex part in result)
+          foreach (Poly2 contour in part.Contours)
+            merged.AddContour(contour);
+        result = new Poly2ExList(ClipPoly2Ex(Poly2Clipper.OperationType.Union, merged, poly));
       }
       return result;
     }

@@ -364,6 +364,38 @@ namespace FenviVan.MelvaTix.GeoTools
       }
     }
     /// <summary>
+    /// Clips each ray to the surface minus its holes, as the overload above; with raysAsLine the
+    /// pieces are also cut to the ray's own extent, from its origin to its end.
+    /// </summary>
+    public static RayXYZArray ClippAxisList( RayXYZArray rayList, Poly3 sur, Poly3List holes, bool raysAsLine )
+    {
+      RayXYZArray axes = new RayXYZArray();
+      foreach( RayXYZ ray in rayList.Rays )
+      {
+        RayXYZArray single = new RayXYZArray();
+        single.Add( ray );
+        double len2 = ray.Dir.x * ray.Dir.x + ray.Dir.y * ray.Dir.y;
+        foreach( RayXYZ piece in ClippAxisList( single, sur, holes ).Rays )
+        {
+          if( !raysAsLine )
+          {
+            axes.Add( piece );
+            continue;
+          }
+          double t0 = ( ( piece.Org.x - ray.Org.x ) * ray.Dir.x + ( piece.Org.y - ray.Org.y ) * ray.Dir.y ) / len2;
+          double t1 = ( ( piece.End.x - ray.Org.x ) * ray.Dir.x + ( piece.End.y - ray.Org.y ) * ray.Dir.y ) / len2;
+          double lo = Math.Max( Math.Min( t0, t1 ), 0.0 );
+          double hi = Math.Min( Math.Max( t0, t1 ), 1.0 );
+          if( ( hi - lo ) * Math.Sqrt( len2 ) > 0.0001 )
+          {
+            axes.Add( new RayXYZ( ray.Org.x + ray.Dir.x * lo, ray.Org.y + ray.Dir.y * lo, 0.0, ray.Dir.x * ( hi - lo ), ray.Dir.y * ( hi - lo ), 0.0, ray.Tag ) );
+          }
+        }
+      }
+      return axes;
+    }
+
+    /// <summary>
     /// Keeps the parts of each ray outside the hole union. Rays that cross fewer than two hole
     /// edges are returned whole.
     /// </summary>

@@ -24,6 +24,39 @@ namespace FenviVan.MelvaTix.IxreTia
 
 		protected BaseObjectCollList constuctAgainList;
 
+		/// <summary>
+		/// Removes the beam areas and node elements (rafters, purlins...) from the roof surfaces of the roof, so
+		/// that the structure can be built anew.
+		/// </summary>
+		internal void RemoveNodeElementsFromRoofsurface(Torvolio.CyGUI.CyProgressDialog progress)
+		{
+			foreach (IBaseObject surfaceObject in roof.FindChildren(typeof(BaseRoofSurface), true))
+			{
+				Torvolio.CaltaRa.Elements.AECElement surface = (Torvolio.CaltaRa.Elements.AECElement)surfaceObject;
+				foreach (IBaseObject child in surface.FindChildren(null, false))
+				{
+					if (child is FenviVan.MelvaTix.Elements.Beams.AECNcNodeElement || child is FenviVan.MelvaTix.Elements.Beams.BaseBeamArea)
+					{
+						surface.RemoveChildElement((Torvolio.CaltaRa.Elements.AECElement)child, false);
+					}
+				}
+			}
+		}
+
+		/// <summary>
+		/// Brings the frames, section planes and surface lists of all creases up to date, which the rafters are
+		/// then laid on.
+		/// </summary>
+		internal void LocateEssentialSectionArea()
+		{
+			foreach (IBaseObject creaseObject in roof.FindChildren(typeof(BaseRoofCrease), true))
+			{
+				BaseRoofCrease crease = (BaseRoofCrease)creaseObject;
+				crease.UpdateCreaseMatrix();
+				crease.UpdateSurfaceLists();
+			}
+		}
+
 		internal static string strJackrafter;
 
 		internal static string strJackrafterDouble;

@@ -35,6 +35,20 @@ namespace FenviVan.MelvaTix.IxreTia
 		}
 
 		/// <summary>
+		/// Fits the rafters into every crease and keeps their axes as the crease's rafter axis field, which the
+		/// crease structure is then built from.
+		/// </summary>
+		private void createCreaseRafters ()
+		{
+			foreach (BaseObject obj in roof.FindChildren (typeof (BaseRoofCrease), true))
+			{
+				BaseRoofCrease crease = (BaseRoofCrease)obj;
+				crease.CreateRafters ();
+				crease.CreaseProperties.Data.RafterAxisField = crease.rafterRays;
+			}
+		}
+
+		/// <summary>
 		/// Create Auto Beams
 		/// </summary>
 		/// <returns></returns>

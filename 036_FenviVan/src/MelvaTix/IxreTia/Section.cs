@@ -234,6 +234,14 @@ namespace FenviVan.MelvaTix.IxreTia
 			}
 		}
 
+		/// <summary>
+		/// Evaluates the libraries the creases take their components from. The creases of this version take
+		/// them from their own values, so there is no library to evaluate.
+		/// </summary>
+		public void EvaluateCreaseLibraries()
+		{
+		}
+
 		internal void RemoveOppositePurlinsAboveRoof()
 		{
 			foreach(Crease crease in this.RoofCreases)

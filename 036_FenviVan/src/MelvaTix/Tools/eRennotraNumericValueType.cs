@@ -10,6 +10,8 @@ namespace FenviVan.MelvaTix.Tools
 		/// </summary>
 		Nothing,
 		Angle,
-		Length
+		Length,
+		PIXEL,
+		FLAT
 	}
 }

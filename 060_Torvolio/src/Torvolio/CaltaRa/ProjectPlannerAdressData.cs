@@ -28,6 +28,7 @@ namespace Torvolio.CaltaRa
 		/// The exception that is thrown when the source argument is a <i>null</i>-reference.</exception>
 		public ProjectPlannerAdressData(ProjectPlannerAdressData source) : base(source)
 		{
+			OfficeLine = source.OfficeLine;
 		}
 
 		/// <summary>
@@ -40,6 +41,11 @@ namespace Torvolio.CaltaRa
 		}
 
 		#endregion
+
+		/// <summary>
+		/// The planner's office line printed on reports; empty when none is set.
+		/// </summary>
+		public string OfficeLine { get; set; } = string.Empty;
 
 		#region Public methods
 

@@ -44,6 +44,32 @@ namespace FenviVan.MelvaTix.Elements.Beams
     }
 
     /// <summary>
+    /// The beam axes the divider lays on the crease's roof surfaces, as GetBeams lays them: the area matrix
+    /// (axes to world), the crease matrix, the axes in the area's frame; no extra rays.
+    /// </summary>
+    internal void apn(ParamFieldDivider divider, FenviVan.MelvaTix.Elements.Roof.BaseRoofCrease crease, out Matrix34 areaMatrix, out Matrix34 creaseMatrix, out Torvolio.CyMath.Collections.Line3List lines, out Torvolio.CyNcStruct.Lib3D.RayXYZArray rays)
+    {
+      areaMatrix = Transformation.Matrix.GetMatrix34();
+      if (crease.CreaseMatrix == null)
+      {
+        crease.UpdateCreaseMatrix();
+      }
+      creaseMatrix = crease.CreaseMatrix;
+      Matrix34 invAreaMatrix = Matrix34.Invert(areaMatrix);
+      Torvolio.CyMath.Collections.Poly3List roofPolys = new Torvolio.CyMath.Collections.Poly3List();
+      foreach (IBaseObject surface in crease.FindRoofSurfaces(false))
+      {
+        CyRoofSurface roofSurface = ((FenviVan.MelvaTix.Elements.Roof.BaseRoofSurface)surface).GetRoofSurface(invAreaMatrix);
+        if (roofSurface != null)
+        {
+          roofPolys.Add(roofSurface);
+        }
+      }
+      lines = divider.GetBeamAxisList(new Matrix34(), roofPolys);
+      rays = null;
+    }
+
+    /// <summary>
     /// The cladding surface (world coordinates) the purlins of this area carry.
     /// </summary>
     public CyRoofSurface CladdingSurface

@@ -17,7 +17,8 @@ namespace FenviVan.MelvaTix.Elements.Common
 		transformed = 8,
 		copied = 16,
 		removed_CNC = 32,
-		roofAutoPlaced = 64
+		roofAutoPlaced = 64,
+		ManuelDivide_NotFloor = 128
 	}
 
 	/// <summary>

@@ -94,6 +94,7 @@ namespace Torvolio.PrilaZo.Attributes
         Root,
         SINGLE,
         STRING,
+        STRING_ARRAY_FT,
         ShapeProperty,
         Single,
         SingleDialogCommon,

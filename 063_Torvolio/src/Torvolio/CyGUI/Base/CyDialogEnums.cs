@@ -103,7 +103,10 @@ namespace Torvolio.CyGUI.Base
 		/// <summary>
 		/// The name of the type's references (edit) page.
 		/// </summary>
-		EditReference
+		EditReference,
+		AllUpperCase,
+		AllSmallerCase,
+		FirstUpperCase
 	}
 
 	/// <summary>

@@ -36,6 +36,30 @@ namespace FenviVan.MelvaTix.Elements.Roof.Cladding
 			}
 		}
 
+		/// <summary>
+		/// True for a sheet of a dormer's cladding: it keeps its own rafter and divider values.
+		/// </summary>
+		internal bool HasDormerFootSheetProperties
+		{
+			get { return base.FindParent(typeof(global::Torvolio.CaltaRa.Elements.BaseDormer)) != null; }
+		}
+
+		/// <summary>
+		/// Takes the rafter values of the parent. A sheet of this version holds no rafter values of its own, so
+		/// there is nothing to take over.
+		/// </summary>
+		internal void CopyParentRafterToChild()
+		{
+		}
+
+		/// <summary>
+		/// Takes the divider values the parent had. A sheet of this version holds no divider of its own, so there
+		/// is nothing to take over.
+		/// </summary>
+		internal void CopyOriginalParentDividerToChild()
+		{
+		}
+
 		public SheetBaseElement(global::Torvolio.CyCore.Document doc, global::FenviVan.MelvaTix.Elements.Beams.BaseNcBeamProperties properties)
 			: base(doc, properties, true)
 		{
