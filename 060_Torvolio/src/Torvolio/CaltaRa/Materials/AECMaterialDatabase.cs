@@ -194,6 +194,81 @@ namespace Torvolio.CaltaRa.Materials
         }
 
         /// <summary>
+        ///     Writes the materials into a configuration file the user chooses.
+        /// </summary>
+        public static bool ExportUserMaterials()
+        {
+            SaveFileDialog dialog = new SaveFileDialog();
+            dialog.Filter = "*" + CyConfig.DefaultConfigExtension + "|*" + CyConfig.DefaultConfigExtension;
+            if (dialog.ShowDialog() != DialogResult.OK)
+                return false;
+            return AECManager.MaterialDatabase.ExportUserMaterials(dialog.FileName);
+        }
+
+        /// <summary>
+        ///     Writes the materials into the configuration file.
+        /// </summary>
+        internal bool ExportUserMaterials(string fileName)
+        {
+            CyConfig config = new CyConfig(fileName);
+            config.Categories.Clear();
+            WriteCategories(config.Categories, root);
+            return config.PersistChanges();
+        }
+
+        /// <summary>
+        ///     Adds the materials of a configuration file the user chooses and saves the database when any was added.
+        /// </summary>
+        public static bool ImportUserMaterials()
+        {
+            OpenFileDialog dialog = new OpenFileDialog();
+            dialog.Filter = "*" + CyConfig.DefaultConfigExtension + "|*" + CyConfig.DefaultConfigExtension;
+            if (dialog.ShowDialog() == DialogResult.OK && AECManager.MaterialDatabase.ImportUserMaterials(dialog.FileName))
+                AECManager.MaterialDatabase.WriteDatabase();
+            return true;
+        }
+
+        /// <summary>
+        ///     Adds the materials of the configuration file whose names the database does not hold yet, in categories
+        ///     of the same names; true when any was added.
+        /// </summary>
+        internal bool ImportUserMaterials(string fileName)
+        {
+            if (!File.Exists(fileName))
+                return false;
+            AECMaterialCategory loaded = new AECMaterialCategory(string.Empty);
+            ReadCategories(new CyConfig(fileName).Categories, loaded);
+            return ImportCategory(loaded, root) > 0;
+        }
+
+        private int ImportCategory(AECMaterialCategory loaded, AECMaterialCategory target)
+        {
+            int added = 0;
+            foreach (AECMaterial material in loaded.Materials)
+            {
+                if (FindMaterial(root, material.Name) == null)
+                {
+                    target.Materials.Add(material);
+                    added++;
+                }
+            }
+            foreach (AECMaterialCategory loadedChild in loaded.Children)
+            {
+                AECMaterialCategory targetChild = null;
+                foreach (AECMaterialCategory child in target.Children)
+                    if (string.Compare(child.Name, loadedChild.Name, StringComparison.OrdinalIgnoreCase) == 0)
+                        targetChild = child;
+                if (targetChild == null)
+                {
+                    targetChild = new AECMaterialCategory(loadedChild.Name, target);
+                    target.Children.Add(targetChild);
+                }
+                added += ImportCategory(loadedChild, targetChild);
+            }
+            return added;
+        }
+
+        /// <summary>
         ///     Creates a new material by cloning the specified material.
         /// </summary>
         /// <param name="nameOrToken">Material name or token to clone.</param>
