@@ -60,17 +60,24 @@ namespace Torvolio.PlugIns.Quantities.Tests
         }
     }
 
+    /// <summary>The apartment's WoflV page as the dialog fills it from its data and writes it back.</summary>
+    class WoflVPage : ApartmentWoflVPropertiesPage
+    {
+        public CyGUI.Base.UpdateDialogDataResult Update(bool toData) { return UpdateDialogData(toData); }
+    }
+
     public class QuantitiesTests
     {
-        /// <summary>The host finds and creates the plug-in from the plug-in folder; its Initialize refuses
-        /// this host, whose application guid is not the one the plug-in asks for.</summary>
+        /// <summary>The host finds and creates the plug-in built into the program's plug-in folder (bin/PlugIns);
+        /// its Initialize refuses this host, whose application guid is not the one the plug-in asks for.</summary>
         [Fact]
         public void HostCreatesThePlugInWhoseHostCheckRefusesThisApplication()
         {
             MainWindow.NewDocument();
             string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
-            File.Copy(typeof(Quantities).Assembly.Location, Path.Combine(dir, "Torvolio.PlugIns.Quantities.dll"));
+            string plugIns = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "PlugIns");
+            File.Copy(Path.Combine(plugIns, "Torvolio.PlugIns.Quantities.dll"), Path.Combine(dir, "Torvolio.PlugIns.Quantities.dll"));
             try
             {
                 Application.PlugInHost.CollectPlugIns(dir);
@@ -78,12 +85,36 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 Assert.Equal("Quantities", data.PlugIn.Name);
                 Application.InitializePlugIns();
                 Assert.False(data.Initialized);
+                Assert.Contains(Application.PlugInHost.LoadErrors, m => m.EndsWith(new InvalidHostAppException().Message));
             }
             finally
             {
                 Application.FinalizePlugIns();
                 Directory.Delete(dir, true);
             }
+        }
+
+        /// <summary>The apartment's WoflV page shows the enclosed flag of new WoflV data, writes the user's
+        /// change back (the data is then kept: no longer new) and refuses data of another kind.</summary>
+        [Fact]
+        public void ApartmentWoflVPageEditsTheEnclosedFlag()
+        {
+            var props = new ApartmentWoflVProperties();
+            var page = new WoflVPage();
+            page.SetDataReference(props);
+            var check = (System.Windows.Forms.CheckBox)page.Controls["chkIsEnclosed"];
+
+            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.DialogUpdated, page.Update(false));
+            Assert.True(check.Checked);
+            Assert.True(props.IsNew);
+
+            check.Checked = false;
+            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.DataValidated, page.Update(true));
+            Assert.False(props.IsEnclosed);
+            Assert.False(props.IsNew);
+
+            page.SetDataReference(new ApartmentProperties());
+            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid, page.Update(false));
         }
 
         /// <summary>The room book's entry of a 4 m x 5 m room lists its floor area with the formula and its area type.</summary>

@@ -9,24 +9,21 @@ using Infragistics.Win.UltraWinDataSource;
 using Infragistics.Win.UltraWinEditors;
 
 using Torvolio.CyMath;
-using Torvolio.CyMath.Geometry3D;
+using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Quantities;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.Visualization;
-using Torvolio.CyCore.Property;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Imaging;
 
 #endregion
 
 namespace Torvolio.PlugIns.Quantities.Export
 {
 	/// <summary>
-	/// Property page that shows and edits the IsEnclosed flag of an ApartmentWoFlVProperties object
+	/// Property page that shows and edits the IsEnclosed flag of an ApartmentWoflVProperties object
 	/// with one checkbox.
 	/// </summary>
 	public class ApartmentWoflVPropertiesPage: QuantitiesDialogPage
@@ -52,7 +49,11 @@ namespace Torvolio.PlugIns.Quantities.Export
 
         #region Konstruktor/Designer
 
-        
+        public ApartmentWoflVPropertiesPage()
+        {
+            InitializeComponent();
+        }
+
         /// <summary>
         /// Designer method 
         /// </summary>
@@ -87,15 +88,15 @@ namespace Torvolio.PlugIns.Quantities.Export
         {
             // Prevent recursive calls
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoChange;
+                return UpdateDialogDataResult.NoOperation;
 
             // Get and check Property-Object
-            ApartmentWoFlVProperties p = Data as ApartmentWoFlVProperties;
+            ApartmentWoflVProperties p = Data as ApartmentWoflVProperties;
 
             // The type check comes before the guard flag is set, so an early return leaves the
             // flag false.
             if (p == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             updatingDialogData = true;
 
@@ -106,13 +107,13 @@ namespace Torvolio.PlugIns.Quantities.Export
             {
                 p.IsEnclosed = chkIsEnclosed.Checked;
 
-                updateResult = UpdateDialogDataResult.InData;
+                updateResult = UpdateDialogDataResult.DataValidated;
             }
             // Update page with data from Data object
             else
             {
                 chkIsEnclosed.Checked = p.IsEnclosed;
-                updateResult = UpdateDialogDataResult.InControls;
+                updateResult = UpdateDialogDataResult.DialogUpdated;
             }
 
             // Reset on the success paths; nothing between setting and resetting the flag throws in
