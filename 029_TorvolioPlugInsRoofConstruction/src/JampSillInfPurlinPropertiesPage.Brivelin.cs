@@ -625,7 +625,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					baseRoof.PreviewSetCurrentMaterial(sectionIndex);
 
 					RoofSection roofSection = roofProperties.RoofSections[sectionIndex];
-					roofProperties.SetRoofSectionTransparent(baseRoof.GetVisualizationObject(), roofSection);
+					((RoofStyleProperties)roofProperties).SetRoofSectionTransparent(baseRoof.GetVisualizationObject(), roofSection);
 					
 					roofProperties.Preview3D.Redraw();
 				}

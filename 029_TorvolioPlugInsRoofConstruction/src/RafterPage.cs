@@ -616,7 +616,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             bool notchAtPurlin = false;
             // The lower edge is notched only for the first crease of a section whose lower purlin
             // is suppressed, and only when the rafter is deeper than the purlin's plumb distance.
-            if (inferiorPurlin.LocationType == ePurlinLocationType.plt_Suppressed && purlinNotch > 0.0001 && creaseIndex == 0)
+            if (inferiorPurlin.LocationType == ePurlinLocationType.eRotatedLocal && purlinNotch > 0.0001 && creaseIndex == 0)
             {
                 notchAtPurlin = true;
             }

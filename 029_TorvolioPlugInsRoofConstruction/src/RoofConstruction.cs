@@ -351,12 +351,12 @@ namespace Torvolio.PlugIns.RoofConstruction
 			plugInHost.MenuAddEntry(plugInMenuEntry);
 			// These specialized tool types are set only if the host knows the file type category;
 			// otherwise the generic placement tool stays in use.
-			IFileTypeCategory itc = IOManager.IOCategories[AECCategoryType.SDS2Data];
+			IFileTypeCategory itc = IOManager.IOCategories[AECCategoryType.RoofWindows];
 			if (itc != null)
 			{
 				ToolPlaceObject.SpecializedToolTypes[itc] = typeof(RoofWindowTool);
 			}
-			IFileTypeCategory itc2 = IOManager.IOCategories[AECCategoryType.SolarQuarivik];
+			IFileTypeCategory itc2 = IOManager.IOCategories[AECCategoryType.SolarPanels];
 			if (itc2 != null)
 			{
 				ToolPlaceObject.SpecializedToolTypes[itc2] = typeof(SolarPanelTool);

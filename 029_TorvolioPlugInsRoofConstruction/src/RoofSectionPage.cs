@@ -391,7 +391,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                     RoofSection rs = dat.RoofSections[this.sIdx];
 
                     ISceneNode visu = roof.GetVisualizationObject();
-                    dat.SetRoofSectionTransparent(visu, rs);
+                    ((RoofStyleProperties)dat).SetRoofSectionTransparent(visu, rs);
 
                     dat.Preview3D.Redraw();
                 }

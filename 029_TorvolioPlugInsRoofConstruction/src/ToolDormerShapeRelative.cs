@@ -60,13 +60,13 @@ namespace Torvolio.PlugIns.RoofConstruction
             if (!cancelled)
             {
                 // The relative-point tool is pushed only once and never on top of another instance
-                // of itself; waitForCompletion hands its result back through OnDataReceived.
+                // of itself; its result comes back through OnDataReceived.
                 if (base.Document.ToolStack.Peek().GetType() != typeof(NestToolPointRelativeTo) && firstActivation)
                 {
                     NestToolPointRelativeTo nestToolPointRelativeTo = new NestToolPointRelativeTo(this, base.Document, base.Foil, "Punkt relativ zu", null);
                     nestToolPointRelativeTo.RelativeToolMouseMove += OnRelativeToolMouseMove;
                     nestToolPointRelativeTo.AllowToggle = false;
-                    base.Document.ToolStack.Push(nestToolPointRelativeTo, waitForCompletion: true);
+                    base.Document.ToolStack.Push(nestToolPointRelativeTo, true);
                     firstActivation = false;
                 }
             }

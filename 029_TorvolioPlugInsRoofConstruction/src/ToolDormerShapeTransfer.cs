@@ -255,9 +255,9 @@ namespace Torvolio.PlugIns.RoofConstruction
             basePropertiesCollList.Add(dormerShapeProps);
             basePropertiesCollList.AddRange(copiedWallProps);
             basePropertiesCollList.AddRange(copiedLayoutProps);
-            // Types A, B and Z give no cursor preview on a section with more than one crease, and
+            // Eyebrow, trapezoidal and hip dormers give no cursor preview on a section with more than one crease, and
             // a null result is returned.
-            if (pickedSection.RoofCreases.Count > 1 && (DormerProps.Typ == eDormerTypes.A || DormerProps.Typ == eDormerTypes.B || DormerProps.Typ == eDormerTypes.Z))
+            if (pickedSection.RoofCreases.Count > 1 && (DormerProps.Typ == eDormerTypes.Eyebrow || DormerProps.Typ == eDormerTypes.Trapezoidal || DormerProps.Typ == eDormerTypes.Hip))
             {
                 return null;
             }

@@ -146,6 +146,7 @@ namespace Torvolio.CyCore
 			this.objectGuid = Guid.NewGuid();
 			this.transformation = new Transform3D();
 			this.objectProps = new BasePropertiesCollList();
+			this.objectProps.Parent = this;
 			this.referencedObjects = new BaseObjectCollList();
 			this.referencedObjects.IsUnique = true;
 			this.referencingObjects = new BaseObjectCollList();
@@ -176,6 +177,7 @@ namespace Torvolio.CyCore
 			{
 				this.objectProps.Add((BaseProperties)props.Clone());
 			}
+			this.objectProps.Parent = this;
 			this.referencedObjects = new BaseObjectCollList(source.referencedObjects);
 			this.referencingObjects = new BaseObjectCollList();
 			this.referencingObjects.IsUnique = true;
@@ -509,6 +511,7 @@ namespace Torvolio.CyCore
 
 		public virtual void OnDeserialization(object sender)
 		{
+			this.objectProps.Parent = this;
 			if (this.referencingObjects == null)
 			{
 				this.referencingObjects = new BaseObjectCollList();

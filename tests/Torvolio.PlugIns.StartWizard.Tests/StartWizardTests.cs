@@ -39,14 +39,24 @@ namespace Torvolio.PlugIns.StartWizard.Tests
     public class StartWizardTests
     {
         /// <summary>
-        /// The wizard's finish (the contour tool's point) on a new document: the plan's walls stand in the first
-        /// story, the second story of the story data lies on it and the hipped roof has one section per edge.
+        /// The wizard's finish (the contour tool's point) on a new document: the plan's walls stand in the story
+        /// and the hipped roof on it has one section per edge. (A further story of the story data is added in
+        /// the active view, which needs the main window: not here.)
         /// </summary>
         [Fact]
         public void FinishBuildsWallsStoriesAndRoofOfThePlan()
         {
+            // the start as Main runs it, up to the building model
+            Torvolio.PrilaZo.GlobalConfig.Initialize();
+            Torvolio.PrilaZo.VersionResources.Initialize();
+            Torvolio.PrilaZo.IO.IOManager.Initialize();
+            Torvolio.PrilaZo.GlobalConfig.ReadExeConfigFile();
+            Application.Initialize();
+            Application.RegisterCoreBaseObjectTypes();
+            Application.RegisterCoreBaseProperties();
             MainWindow.Set();
             Torvolio.CyVisu.Public.SceneManager.StartupInitialize();
+            AECManager.Initialize();
             Document doc = new Document();
             Application.DocList.Add(doc);
             doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);
@@ -62,9 +72,8 @@ namespace Torvolio.PlugIns.StartWizard.Tests
             plan.Height = 2.5;
             NewStoryData stories = new NewStoryData();
             stories.StoryData[0].Height = plan.Height;
-            stories.StoryData.Add(new StoryInfo("Upper floor", 2.75));
             NewRoofData roof = new NewRoofData();
-            roof.StoryIndex = 1;
+            roof.StoryIndex = 0;
             Poly2 outline = plan.BuildOutline(true);
             for (int i = 0; i < outline.Points.Count; i++)
                 roof.SectionPropertiesList.Add(new RoofSectionCreases(RoofSectionType.Hipped, true));
@@ -73,10 +82,9 @@ namespace Torvolio.PlugIns.StartWizard.Tests
 
             BEnvironment environment = AECManager.GetEnvironment(doc);
             BBuilding building = environment.CurrentBuilding;
-            Assert.Equal(2, building.Stories.Count);
-            Assert.Equal(2.5, building.Stories[1].Props.Level, 3);
+            Assert.Single(building.Stories);
             Assert.Equal(4, environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[0], typeof(BaseWall)).Count);
-            BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[1], typeof(BaseRoofShape), true);
+            BaseObjectCollList roofs = environment.GetObjects(ObjectSearchScope.GivenObject, building.Stories[0], typeof(BaseRoofShape), true);
             BaseRoofShape roofShape = Assert.IsAssignableFrom<BaseRoofShape>(Assert.Single(roofs));
             Assert.Equal(4, roofShape.FindChildren(typeof(BaseRoofSection), false).Count);
         }

@@ -125,7 +125,7 @@ namespace Torvolio.ZenlaFen.Tests
                 // Plug-ins that initialize put their categories in the window; a category shows its tools.
                 UltraToolbar categories = toolbars.Toolbars["PlugIn"];
                 string[] names = categories.Tools.Cast<ToolBase>().Select(t => t.SharedProps.Caption).ToArray();
-                Assert.Subset(new HashSet<string>(names), new HashSet<string> { "2D Graphics", "Stairs", "Terrain" });
+                Assert.Subset(new HashSet<string>(names), new HashSet<string> { "2D Graphics", "Stairs", "Terrain", "Roof" });
                 window.InvokeToolClickEvent(categories.Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
                 ToolBase line = toolbars.Toolbars["What"].Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Line");
                 Assert.Equal(Infragistics.Win.DefaultableBoolean.True, line.InstanceProps.Visible);

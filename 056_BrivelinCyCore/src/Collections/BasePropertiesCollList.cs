@@ -29,6 +29,8 @@ namespace Torvolio.CyCore.Collections
 		private int version;
 		[NonSerialized]
 		private object tag;
+		[NonSerialized]
+		private object parent;
 
 		public BasePropertiesCollList() : this(16) { }
 
@@ -90,6 +92,23 @@ namespace Torvolio.CyCore.Collections
 			set { this.tag = value; }
 		}
 
+		/// <summary>
+		/// The object the properties belong to (a base object's own list): its elements, and each
+		/// element added or set while it is set, get it as their Parent.
+		/// </summary>
+		public object Parent
+		{
+			get { return this.parent; }
+			set
+			{
+				this.parent = value;
+				for (int i = 0; value != null && i < this.count; i++)
+				{
+					if (this.items[i] != null) this.items[i].Parent = value;
+				}
+			}
+		}
+
 		public virtual bool IsFixedSize { get { return this.isReadOnly; } }
 
 		public virtual bool IsReadOnly { get { return this.isReadOnly; } }
@@ -130,6 +149,7 @@ namespace Torvolio.CyCore.Collections
 				this.CheckIndex(index, this.count);
 				if (this.isUnique && this.IndexOf(value) >= 0 && this.IndexOf(value) != index) throw new NotSupportedException("The list holds this element already.");
 				this.items[index] = value;
+				if (this.parent != null && value != null) value.Parent = this.parent;
 				this.version++;
 			}
 		}
@@ -140,6 +160,7 @@ namespace Torvolio.CyCore.Collections
 			if (this.isUnique && this.IndexOf(value) >= 0) throw new NotSupportedException("The list holds this element already.");
 			this.EnsureCapacity(this.count + 1);
 			this.items[this.count] = value;
+			if (this.parent != null && value != null) value.Parent = this.parent;
 			this.version++;
 			return this.count++;
 		}
@@ -184,6 +205,7 @@ namespace Torvolio.CyCore.Collections
 			this.EnsureCapacity(this.count + 1);
 			Array.Copy(this.items, index, this.items, index + 1, this.count - index);
 			this.items[index] = value;
+			if (this.parent != null && value != null) value.Parent = this.parent;
 			this.count++;
 			this.version++;
 		}

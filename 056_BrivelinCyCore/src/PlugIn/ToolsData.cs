@@ -26,8 +26,9 @@ namespace Torvolio.CyCore.PlugIn
 			CommandButton = Button,
 			ButtonWithState = StateButton,
 			ButtonWithoutState = Button,
-			ToggleSingle = 7,
-			Simple,
+			// a toggle of a toolbar (on/off): a state button of the window
+			ToggleSingle = StateButton,
+			Simple = 8,
 			Popup,
 			// one kind under the names its callers give it (the window reads Menu, PopupMenu and PopUpMenu alike)
 			PopupMenu = PopUpMenu,
@@ -35,8 +36,9 @@ namespace Torvolio.CyCore.PlugIn
 			Menu = PopUpMenu,
 			MenuWithSubTools = 13,
 			Submenu,
-			SubTool,
-			DropDown,
+			// a tool holding sub tools (the roof plug-in's roof and dormer menus): a popup menu
+			SubTool = PopUpMenu,
+			DropDown = 16,
 			// the items of a category tool: the window looks for the checked state button among them
 			DropDownItem = StateButton,
 			HowButton = 18,
@@ -45,7 +47,8 @@ namespace Torvolio.CyCore.PlugIn
 			// a popup menu whose checked state button is its selected sub tool
 			CategoryTool = PopUpMenu,
 			SpecializedTool = 22,
-			BaseObject,
+			// a tool that places an object of a base object type, and its how tools: a state button
+			BaseObject = StateButton,
 			// a tool that acts at once when clicked: a push button
 			Immediate = Button,
 			Locking = 25,

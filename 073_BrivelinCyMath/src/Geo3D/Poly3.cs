@@ -834,6 +834,7 @@ namespace Torvolio.CyMath.Geo3D
 			{
 			// Unknown axes are treated like XAxis and drop x.
 			case Util.AxisType.XAxis: // yz-plane (drop the x component).
+			case Util.AxisType.YZ:
 			default:
 				foreach (Vector3 v3 in points)
 				{
@@ -841,12 +842,14 @@ namespace Torvolio.CyMath.Geo3D
 				}
 				break;
 			case Util.AxisType.YAxis: // xz-plane (drop the y component).
+			case Util.AxisType.XZ:
 				foreach (Vector3 v3 in points)
 				{
 					poly2.Points.Add(new Vector2(v3.x, v3.z));
 				}
 				break;
 			case Util.AxisType.ZAxis: // xy-plane (drop the z component).
+			case Util.AxisType.XY:
 				foreach (Vector3 v3 in points)
 				{
 					poly2.Points.Add(new Vector2(v3.x, v3.y));

@@ -15,14 +15,10 @@ namespace Infragistics.Shared
 
         public T this[int index] { get { return List[index]; } }
 
+        /// <summary>The item with <paramref name="key"/>, or null: the program's callers test the result for null.</summary>
         public T this[string key]
         {
-            get
-            {
-                T item = Find(key);
-                if (item == null) throw new KeyNotFoundException("Key not found: " + key);
-                return item;
-            }
+            get { return Find(key); }
         }
 
         /// <summary>The item with <paramref name="key"/> (case-insensitive), or null.</summary>

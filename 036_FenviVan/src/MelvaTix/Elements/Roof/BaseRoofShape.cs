@@ -2938,6 +2938,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         protected override void SetOppositeSections()
         {
+            // The edge infos (types, neighbours, active sides) of the just computed surfaces are
+            // what the opposite sections and the timber structure are found by.
+            CalcRoofEdgeInfos();
             BaseObjectCollList sectionList = FindChildren(typeof(BaseRoofSection), false);
             foreach (IBaseObject iSection in sectionList)
             {

@@ -43,6 +43,14 @@ namespace Torvolio.CaltaRa.Elements.Openings
 			Top = 2,
 			Bottom = 3
 		}
+		/// <summary>
+		/// Value of a RevealTypes entry: 0 gives a reveal square to the window, eRevealFree one
+		/// at the side's RevealAngles entry.
+		/// </summary>
+		public enum RevealType
+		{
+			eRevealFree = 1
+		}
 		#endregion
 		
 		#region private params
