@@ -25,11 +25,11 @@ namespace Brivelin.PlugIns.PsiTherm
 
     void SetClimateData(eTypeOfClimateData typ, double t_outside, double t_inside);
 
-    bool CreateHeatArea(Poly2 poly, IAECMaterial material, bool asHole, eMeshDensity typ, bool asWindow);
+    bool CreateHeatArea(Poly2 poly, IAECMaterial material, bool asHole = false, eMeshDensity typ = eMeshDensity.middle, bool asWindow = false);
 
     bool CreateHeatBoundary(BoundaryType type, Poly2 poly, Color color, string text, double psiTemp, double psiRs, double fTemp, double fRs);
 
-    bool CreateUValueSection(Vector2 p1, Vector2 p2, string text, double lenght, double FxValue);
+    bool CreateUValueSection(Vector2 p1, Vector2 p2, string text, double lenght, double FxValue = 1.0);
 
     bool CreateUValueSection(Vector2 p1, Vector2 p2, string text, double lenght, double FxValue, double uValue);
 

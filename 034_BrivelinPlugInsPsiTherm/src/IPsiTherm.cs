@@ -17,7 +17,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
     IPsiDetailElement GetCurrentDetail(IView activeView);
 
-    IPsiDetailElement CreatePsiThermView(IView activeView, double scale);
+    IPsiDetailElement CreatePsiThermView(IView activeView, double scale = 20);
   }
 
   public class PsiThermEvents

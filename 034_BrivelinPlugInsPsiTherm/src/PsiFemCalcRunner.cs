@@ -5,6 +5,7 @@ using System.Text;
 
 using Brivelin;
 using System.Windows.Forms;
+using Application = System.Windows.Forms.Application;
 using System.Globalization;
 using System.ComponentModel;
 using System.Threading;
@@ -20,10 +21,13 @@ using Torvolio.CyMath;
 using DraraLio.FemMath;
 using Brivelin.PlugIns.PsiTherm.Mesh;
 using Brivelin.PlugIns.PsiTherm.Forms;
-using Brivelin.PlugIns.PsiTherm.Printout;
+using Brivelin.PlugIns.PsiTherm.Calculation;
 using Torvolio.CaltaRa;
 using Brivelin.PlugIns.PsiTherm.L2DMatrix;
 using ZT = A.ZT;
+using MeshNode = A.AR;
+using MeshFace = A.KM;
+using FaceLink = A.WM;
 
 namespace Brivelin.PlugIns.PsiTherm
 {
@@ -43,7 +47,7 @@ namespace Brivelin.PlugIns.PsiTherm
         PsiThermCalcProtocol femProtocol;
         IView myView;
         PsiDetailElement myPsiElement;
-        LauncherFemCalc femCalc;
+        FemMesh2D femCalc;
         BackgroundWorker worker;
         DoWorkEventArgs eWorker;
 
@@ -130,11 +134,11 @@ namespace Brivelin.PlugIns.PsiTherm
                 }
                 // The boundary list is rebuilt on every run. The mesh and launcher are built only
                 // when none exists yet.
-                myPsiElement.InitMyBoundaryList();
-                if (myPsiElement.Mesh == null)
+                myPsiElement.InitFromData(myView);
+                if ((femCalc = myPsiElement.Mesh) == null)
                 {
-                    femCalc = myPsiElement.InitFelCalcObj();
-                    femCalc.OnCalculate += new LauncherFemCalc.LauncherFemHandler(OnCalculateForm);
+                    femCalc = myPsiElement.Mesh = myPsiElement.New2DMesh();
+                    femCalc.MeshEvent += new A.LR.TM(OnCalculateForm);
                    
                     if (!FemCalcPsiFirst(myView))
                     {
@@ -167,11 +171,11 @@ namespace Brivelin.PlugIns.PsiTherm
                 switch (psiProps.CalcType)
                 {
                     case ePsiThermTypeOfCalculation.psiValue:
-                        myPsiElement.FemHeat = femCalc.LauncherCalcPsi(LauncherFemType.PsiCalc, worker, eWorker);
+                        myPsiElement.FemHeat = femCalc.CreateFemHeat(eMeshCalcType.psiValue, worker, eWorker);
                         myPsiElement.ResultsPsiCalc =  new ResultPsiValuesClass();
                         break;
                     case ePsiThermTypeOfCalculation.fValue:
-                        myPsiElement.FemHeat = femCalc.LauncherCalcPsi(LauncherFemType.FValCalc, worker, eWorker);
+                        myPsiElement.FemHeat = femCalc.CreateFemHeat(eMeshCalcType.fValue, worker, eWorker);
                         myPsiElement.ResultsFValCalc = new ResultFValuesClass();
                         break;
                 }
@@ -181,7 +185,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     {
                         // Post-processing runs only while the boundary count stays below the node
                         // limit. Otherwise the launcher has already reported the limit.
-                        if (femCalc.BoundaryList.Count < (int)PsiTherm.MaxCountNodes)
+                        if (femCalc.ik.Count < (int)PsiTherm.MaxCountNodes)
                         {
                             bool b_convergence;
                             double convergence;
@@ -243,13 +247,13 @@ namespace Brivelin.PlugIns.PsiTherm
                        break;
                 }
             }
-            myPsiElement.InitMyBoundaryList();
+            myPsiElement.InitFromData(myView);
 
             // An existing launcher and mesh are reused; they are only built on the first call.
             if (femCalc == null)
             {
-                femCalc = myPsiElement.InitFelCalcObj();
-                femCalc.OnCalculate += new LauncherFemCalc.LauncherFemHandler(OnCalculateForm); 
+                femCalc = myPsiElement.Mesh = myPsiElement.New2DMesh();
+                femCalc.MeshEvent += new A.LR.TM(OnCalculateForm); 
                 if (!FemCalcPsiFirst(myView))
                 {
                     if (eWorker.Cancel == false)
@@ -267,11 +271,11 @@ namespace Brivelin.PlugIns.PsiTherm
             switch (psiProps.CalcType)
             {
                 case ePsiThermTypeOfCalculation.psiValue:
-                    myPsiElement.FemHeat = femCalc.LauncherCalcPsi(LauncherFemType.PsiCalc, null, null);
+                    myPsiElement.FemHeat = femCalc.CreateFemHeat(eMeshCalcType.psiValue, null, null);
                     myPsiElement.ResultsPsiCalc =  new ResultPsiValuesClass();
                     break;
                 case ePsiThermTypeOfCalculation.fValue:
-                    myPsiElement.FemHeat = femCalc.LauncherCalcPsi(LauncherFemType.FValCalc, null, null);
+                    myPsiElement.FemHeat = femCalc.CreateFemHeat(eMeshCalcType.fValue, null, null);
                     myPsiElement.ResultsFValCalc = new ResultFValuesClass();
                     break;
             }
@@ -296,17 +300,17 @@ namespace Brivelin.PlugIns.PsiTherm
             switch (psiProps.CalcType)
             {
                 case ePsiThermTypeOfCalculation.psiValue:
-                    myEndFEM = femCalc.LauncherCalcPsi(LauncherFemType.PsiCalc, false, out bf, null, null);
+                    myEndFEM = femCalc.P(eMeshCalcType.psiValue, false, out bf, null, null);
                     break;
                 case ePsiThermTypeOfCalculation.fValue:
-                    myEndFEM = femCalc.LauncherCalcPsi(LauncherFemType.FValCalc, false, out bf, null, null);
+                    myEndFEM = femCalc.P(eMeshCalcType.fValue, false, out bf, null, null);
                     break;
             }
             if (myEndFEM != null)
             {
-                if (femCalc.BoundaryList.Count < (int)PsiTherm.MaxCountNodes)
+                if (femCalc.ik.Count < (int)PsiTherm.MaxCountNodes)
                 {
-                    List<BoundaryNode> tempPlotList;
+                    List<BoundaryColum> tempPlotList;
                     bool b_convergence;
                     double convergence;
                     // Without a convergence check the element's mesh has not been solved since
@@ -314,16 +318,16 @@ namespace Brivelin.PlugIns.PsiTherm
                     if (psiProps.CalcCheckConvergence == false)
                     {
                         myFem.ExternStep001_InitBoundaryTable();
-                        LauncherFemCalc.InsertMyBoundaryConditionsIntoFEM(femCalc.BoundaryListPsiValues, myFem, bf, false);
+                        A.LR.V(femCalc.BoundaryColums, myFem, bf, false);
                         if (!ConvergenceCheck001(out b_convergence, out convergence))
                             return false;
                     }
 
-                    tempPlotList = femCalc.BoundaryListPsiValues;
+                    tempPlotList = femCalc.BoundaryColums;
                     // The f-value run uses the fictitious boundary list instead of the psi list.
                     if (psiProps.CalcType == ePsiThermTypeOfCalculation.fValue)
                     {
-                        tempPlotList = femCalc.FictList;
+                        tempPlotList = femCalc.AdiabatBoundaryColums;
                     }
 
                     bool nonHomogeneousZones = false;
@@ -350,13 +354,13 @@ namespace Brivelin.PlugIns.PsiTherm
                             femRessourceText2(ZT.L(73941), ZT.L(19814));
                         }
 
-                        List<BoundaryNode> tempPlotList2 = new List<BoundaryNode>();
+                        List<BoundaryColum> tempPlotList2 = new List<BoundaryColum>();
                         // Unit-load setup per room: boundaries of the current room get 1 and all
                         // others 0, as temperature on flow boundaries or as flux on heat
                         // generators. Entries without a BoundaryElement are dropped.
-                        foreach (BoundaryNode kn in tempPlotList)
+                        foreach (BoundaryColum kn in tempPlotList)
                         {
-                            BoundaryElement tempBEl = kn.BPe as BoundaryElement;
+                            BoundaryElement tempBEl = kn.owner as BoundaryElement;
                             if (tempBEl != null)
                             {
                                 double f0 = 0.0d;
@@ -364,17 +368,17 @@ namespace Brivelin.PlugIns.PsiTherm
                                 {
                                     f0 = 1.0;
                                 }
-                                BoundaryNode kn2 = new BoundaryNode(kn);
-                                if (kn2.typ == BCType.fvalue02_Flow)
-                                    kn2.T = f0;
-                                else if (kn2.typ == BCType.HeatGenerator)
-                                    kn2.q = f0;
+                                BoundaryColum kn2 = new BoundaryColum(kn.line, kn.bcTyp, kn.bcValue, kn.bcTemp, kn.owner);
+                                if (kn2.bcTyp == BCType.fvalue02_Flow)
+                                    kn2.bcTemp = f0;
+                                else if (kn2.bcTyp == BCType.HeatGenerator)
+                                    kn2.bcValue = f0;
                                 tempPlotList2.Add(kn2);
                             }
                         }
 
                         roomFEM.ExternStep001_InitBoundaryTable();
-                        LauncherFemCalc.InsertMyBoundaryConditionsIntoFEM(tempPlotList2, roomFEM, bf, false);
+                        A.LR.V(tempPlotList2, roomFEM, bf, false);
                                                 
                         if (femProtocol != null)
                         {
@@ -454,15 +458,15 @@ namespace Brivelin.PlugIns.PsiTherm
                                 // Homogeneous zones: the coupling to a neighbour is the sum of the
                                 // flows on that neighbour's boundaries. Flows above 1e-6 are also
                                 // listed in the report text.
-                                foreach (BoundaryNode kn in tempPlotList2)
+                                foreach (BoundaryColum kn in tempPlotList2)
                                 {
-                                    BoundaryNode kn2 = kn;
-                                    BoundaryElement tempBEl = kn2.BPe as BoundaryElement;
+                                    BoundaryColum kn2 = kn;
+                                    BoundaryElement tempBEl = kn2.owner as BoundaryElement;
                                     if (tempBEl != null)
                                     {
                                         if (tempBEl.BoundProps.RoomNumber == iNeigID)
                                         {
-                                            BoundaryFlowEntry foundbfe = PsiDetailElement.GetBoundaryFlowEntryOfKM(roomBF, kn2);
+                                            BoundaryFlowEntry foundbfe = PsiDetailElement.FindBoundFlowEntry(roomBF, kn2);
 
                                             if (foundbfe != null)
                                             {
@@ -493,16 +497,16 @@ namespace Brivelin.PlugIns.PsiTherm
                                     imText += String.Format(ZT.L(74026),
                                         (i_plus_flow * -1.0));
 
-                                    foreach (BoundaryNode kn in tempPlotList2)
+                                    foreach (BoundaryColum kn in tempPlotList2)
                                     {
-                                        BoundaryNode kn2 = kn;
-                                        BoundaryElement tempBEl = kn2.BPe as BoundaryElement;
+                                        BoundaryColum kn2 = kn;
+                                        BoundaryElement tempBEl = kn2.owner as BoundaryElement;
                                         if (tempBEl != null)
                                         {
                                             if ((tempBEl.BoundProps.RoomNumber != i_Core_roomNumber) &&
                                                 (tempBEl.BoundProps.RoomNumber != i_neigMyRoomNumber))
                                             {
-                                                BoundaryFlowEntry foundbfe = PsiDetailElement.GetBoundaryFlowEntryOfKM(roomBF, kn2);
+                                                BoundaryFlowEntry foundbfe = PsiDetailElement.FindBoundFlowEntry(roomBF, kn2);
                                                 if (foundbfe != null)
                                                 {
                                                     if ((Math.Abs(foundbfe.q) > 0.000001) && (foundbfe.q < 0.0))
@@ -751,11 +755,11 @@ namespace Brivelin.PlugIns.PsiTherm
                 }
                 else if (e.description == ZT.L(34814))
                 {
-                    LauncherFemCalc launcher = e.sender as LauncherFemCalc;
+                    FemMesh2D launcher = e.sender as FemMesh2D;
                     // Reaching the node limit switches the drawing to element view. It also
                     // rewrites the event's description and data so the sender can see that the
                     // limit was hit.
-                    if ((ulong)launcher.BoundaryList.Count > PsiTherm.MaxCountNodes - 1ul)
+                    if ((ulong)launcher.ik.Count > PsiTherm.MaxCountNodes - 1ul)
                     {
                         femWriteln("");
                         femWriteln(ZT.L(74831));
@@ -775,7 +779,7 @@ namespace Brivelin.PlugIns.PsiTherm
                         return;
                     }
                     femRessourceText(ZT.L(75022), ZT.L(20037),
-                        launcher.BoundaryList.Count.ToString() + ResourceHelper.GetString(ZT.L(20062)));
+                        launcher.ik.Count.ToString() + ResourceHelper.GetString(ZT.L(20062)));
                 }
             }
         }
@@ -948,13 +952,13 @@ namespace Brivelin.PlugIns.PsiTherm
                 foreach (MeshNode kn in tempPlotList)
                 {
                     double fB = 0.0;
-                    foreach (FaceLink wm in kn.FaceListObj)
+                    foreach (FaceLink wm in kn.L)
                     {
-                        if (wm.BEl != null)
+                        if (wm.hf != null)
                         {
-                            if (wm.BEl.Node != null)
+                            if (wm.hf.hc != null)
                             {
-                                double faDist = (double)kn.Tag - (double)wm.BEl.Node.Tag;
+                                double faDist = (double)kn.Tag - (double)wm.hf.hc.Tag;
                                 if (Math.Abs(faDist) > Acorr)
                                 {
                                     // fB starts at 0, so only positive differences towards a
@@ -1008,9 +1012,9 @@ namespace Brivelin.PlugIns.PsiTherm
                 return;
 
             bool bhasheatsource = false;
-            foreach (FrameRegion fr in femCalc.Frames)
+            foreach (A.ForeignRegion fr in femCalc.Edges)
             {
-                if (fr.Element is HeatSourceElement)
+                if (fr.Owner is HeatSourceElement)
                 {
                     bhasheatsource = true;
                     break;
@@ -1095,12 +1099,12 @@ namespace Brivelin.PlugIns.PsiTherm
             }
 
             double ffZ = 0.0;
-            foreach (BoundaryNode kn in femCalc.BoundaryListPsiValues)
+            foreach (BoundaryColum kn in femCalc.BoundaryColums)
             {
-                BoundaryFlowEntry bfe = PsiDetailElement.GetBoundaryFlowEntryOfKM(blist, kn);
+                BoundaryFlowEntry bfe = PsiDetailElement.FindBoundFlowEntry(blist, kn);
                 if (bfe != null)
                 {
-                    BoundaryElement myBEl = kn.BPe as BoundaryElement;
+                    BoundaryElement myBEl = kn.owner as BoundaryElement;
                     if (myBEl != null)
                     {
                         BoundaryPropertries mp = myBEl.BoundProps;
@@ -1117,7 +1121,7 @@ namespace Brivelin.PlugIns.PsiTherm
                                     break;
                             }
                         }
-                        myBEl.SetLetteringHeatflow(kn.num, bfe.q);
+                        myBEl.SetLetteringHeatflow(kn.psiNumber, bfe.q);
                     }
                 }
             }
@@ -1125,7 +1129,7 @@ namespace Brivelin.PlugIns.PsiTherm
             // with positive flow and a surface resistance above cSmallZero count towards the
             // coefficient.
             fmaxPositiv = ffZ;
-            PsiDetailElement.GetNodeTemperatureListOfBoundaryFlowEntryO(blist, myFem.BoundaryListPsiValues);
+            PsiDetailElement.GetNodeTemperatureListOfBoundaryFlowEntryO(blist, resultsPsiCalc.BoundaryListPsiValues);
 
             if (nfi.IsReadOnly == false)
             {
@@ -1141,7 +1145,7 @@ namespace Brivelin.PlugIns.PsiTherm
             femWriteln(String.Format(ResourceHelper.GetString(ZT.L(20237))));
 
 
-            BaseObjectCollList fwins = myPsiElement.GetUValueSections();
+            BaseObjectCollList fwins = myPsiElement.GetUValueSectionList();
             if (psiProps.Modus != ePsiThermModus.psiTherm_Module)
             {
                 femWriteln("");
@@ -1196,8 +1200,8 @@ namespace Brivelin.PlugIns.PsiTherm
                 Lu2 = fmaxPositiv / deltaTemp * deltaTempCorrFactor;
                 femWriteln(String.Format(ResourceHelper.GetString(ZT.L(20310)), Lu2));
                 femWriteln(String.Format(ZT.L(78428)));
-                psiProps.Value_f_L2D = deltaTempCorrFactor;
-                psiProps.Value_L2D = Lu2;
+                resultsPsiCalc.Value_f_L2D = deltaTempCorrFactor;
+                resultsPsiCalc.Value_L2D = Lu2;
             }
             else
             {
@@ -1210,7 +1214,7 @@ namespace Brivelin.PlugIns.PsiTherm
             // turned into a psi value. Missing module properties are created and added first.
             if (psiProps.Modus == ePsiThermModus.psiTherm_Module)
             {
-                PsiModuleElement mymodule = myPsiElement.GetModuleElement();
+                PsiModuleElement mymodule = myPsiElement.GetChildPsiModuleElement();
                 if (mymodule != null)
                 {
                     mymodule.BoundContur = myPsiElement.BoundContur;
@@ -1232,13 +1236,13 @@ namespace Brivelin.PlugIns.PsiTherm
                         psiMP.Description = psiProps.GenePosName1;
                     psiMP.ModuleCalcType = psiProps.ModuleCalcType;
                     // Below version level 5 the version tag is stored as empty.
-                    if (PsiTherm.VersionLevel < 5)
+                    if (PsiTherm.al < 5)
                         psiMP.Version = "";
                 }
             }
             else
             {
-                List<PsiModuleSymbol> fwin = PsiDetailElement.GetModuleSymbols(((BGroup)myPsiElement.Foil).BaseObjectList);
+                List<PsiModuleSymbol> fwin = PsiDetailElement.InitModuleSymbols(((BGroup)myPsiElement.Foil).BaseObjectList);
 
 
                 if (nfi.IsReadOnly == false)
@@ -1419,10 +1423,10 @@ namespace Brivelin.PlugIns.PsiTherm
                     femWriteln("");
                     Psi_Value = lu2_Value;
                 }
-                psiProps.Value_Psi_rechn_ers = lux_Value;
-                psiProps.Value_Psi_ref_det = Psi_ref_det_Value;
-                psiProps.Value_Psi_ref_Ers = Psi_ref_Ers_Value;
-                psiProps.Value_Psi = Psi_Value;
+                resultsPsiCalc.Value_Psi_rechn_ers = lux_Value;
+                resultsPsiCalc.Value_Psi_ref_det = Psi_ref_det_Value;
+                resultsPsiCalc.Value_Psi_ref_Ers = Psi_ref_Ers_Value;
+                resultsPsiCalc.Value_Psi = Psi_Value;
             }
         }
 
@@ -1478,15 +1482,15 @@ namespace Brivelin.PlugIns.PsiTherm
             // Walks the fictitious boundary list of the f-value run. Heat sources are collected,
             // inside faces give the critical minimum, outside faces give the outside minimum, and
             // each boundary element gets its flow lettering.
-            foreach (BoundaryNode kn in femCalc.FictList)
+            foreach (BoundaryColum kn in femCalc.AdiabatBoundaryColums)
             {
-                BoundaryFlowEntry bfe = PsiDetailElement.GetBoundaryFlowEntryOfKM(blist, kn);
+                BoundaryFlowEntry bfe = PsiDetailElement.FindBoundFlowEntry(blist, kn);
                 if (bfe != null)
                 {
-                    BoundaryElement myBEl = kn.BPe as BoundaryElement;
+                    BoundaryElement myBEl = kn.owner as BoundaryElement;
                     if (myBEl == null)
                     {
-                        if (kn.BPe is HeatSourceElement)
+                        if (kn.owner is HeatSourceElement)
                         {
                             heatSources.Add(bfe);
                         }
@@ -1530,7 +1534,7 @@ namespace Brivelin.PlugIns.PsiTherm
                                     }
                             }
                         }
-                        myBEl.SetLetteringHeatflow(kn.num, bfe.q);
+                        myBEl.SetLetteringHeatflow(kn.psiNumber, bfe.q);
                     }
                 }
             }
@@ -1559,7 +1563,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 blist.Remove(bfe);
             }
 
-            PsiDetailElement.GetNodeTemperatureListOfBoundaryFlowEntryO(blist, psiProps.BoundaryListFValues);
+            PsiDetailElement.GetNodeTemperatureListOfBoundaryFlowEntryO(blist, resultsFValCalc.BoundaryListFValues);
             if (femProtocol != null)
             {
                 bool bFullOut = true;
@@ -1571,8 +1575,8 @@ namespace Brivelin.PlugIns.PsiTherm
                     ref values_te,
                     ref values_ti);
                 double values_fRsi = (values_ti - values_te);
-                psiProps.MinTemperatureInside = minminTempInside;
-                psiProps.MinTemperatureOutside = minTempOutsideFaces;
+                resultsFValCalc.MinTemperatureInside = minminTempInside;
+                resultsFValCalc.MinTemperatureOutside = minTempOutsideFaces;
 
                 double values_critical = minminTempInside;
                 if (ktm3NodeID_min >= 0)
@@ -1585,49 +1589,49 @@ namespace Brivelin.PlugIns.PsiTherm
                 }
 
 
-                psiProps.Str_Tab1Corr = ZT.L(32381);
+                resultsFValCalc.Str_Tab1Corr = ZT.L(32381);
                 if (doOffset == true)
                 {
                     switch (psiProps.ModuleFrameTyp)
                     {
                         case ePsiThermModuleFrameTyp.Bruestung:
-                            psiProps.Str_Tab1Place = Resources.Strings.strModuleParapet;
+                            resultsFValCalc.Str_Tab1Place = Resources.Strings.strModuleParapet;
                             break;
                         case ePsiThermModuleFrameTyp.Laibung:
-                            psiProps.Str_Tab1Place = Resources.Strings.strModuleWindowReveal;
+                            resultsFValCalc.Str_Tab1Place = Resources.Strings.strModuleWindowReveal;
                             break;
                         case ePsiThermModuleFrameTyp.Sturz:
-                            psiProps.Str_Tab1Place = Resources.Strings.strModuleWindowLintel;
+                            resultsFValCalc.Str_Tab1Place = Resources.Strings.strModuleWindowLintel;
                             break;
-                        default: psiProps.Str_Tab1Place = ZT.L(32381);
+                        default: resultsFValCalc.Str_Tab1Place = ZT.L(32381);
                             break;
                     }
 
                     switch (psiProps.ModuleFrameMat)
                     {
                         case ePsiThermModuleFrameMat.Holz_KST:
-                            psiProps.Str_Tab1Mate = Resources.Strings.strModuleFrameMat1;
+                            resultsFValCalc.Str_Tab1Mate = Resources.Strings.strModuleFrameMat1;
                             break;
                         case ePsiThermModuleFrameMat.Metall:
-                            psiProps.Str_Tab1Mate = Resources.Strings.strModuleFrameMat2;
+                            resultsFValCalc.Str_Tab1Mate = Resources.Strings.strModuleFrameMat2;
                             break;
-                        default: psiProps.Str_Tab1Mate = ZT.L(32381);
+                        default: resultsFValCalc.Str_Tab1Mate = ZT.L(32381);
                             break;
                     }
-                    psiProps.Value_Tab1 = psiProps.ModuleFRSiCorr;
+                    resultsFValCalc.Value_Tab1 = psiProps.ModuleFRSiCorr;
                     femWriteln("");
                     femRessourceText(ZT.L(79865), ZT.L(20839));
                     femWriteln("");
                     femWriteln(String.Format(
                         ZT.L(9899),
                         Resources.Strings.strModuleFrameTyp,
-                        psiProps.Str_Tab1Place));
+                        resultsFValCalc.Str_Tab1Place));
                     femWriteln(String.Format(
                         ZT.L(9899),
                         Resources.Strings.strModuleFrameMat,
-                        psiProps.Str_Tab1Mate));
+                        resultsFValCalc.Str_Tab1Mate));
                     femWriteln(String.Format(Resources.Strings.strFEMCalc98,
-                        psiProps.Value_Tab1));
+                        resultsFValCalc.Value_Tab1));
                 }
 
                 String s_15 = outputFMin(myFEM, minminTempInside, ktm3NodeID_min);
@@ -1650,8 +1654,8 @@ namespace Brivelin.PlugIns.PsiTherm
                     psiProps.FRsiCalcTsi = values_critical;
                     psiProps.FRsiCalcTe = values_te;
                     psiProps.FRsiCalcTi = values_ti;
-                    psiProps.FRsiCalcPosX = psiProps.x;
-                    psiProps.FRsiCalcPosY = psiProps.y;
+                    psiProps.FRsiCalcPosX = psi_PosOfMinTempInside.x;
+                    psiProps.FRsiCalcPosY = psi_PosOfMinTempInside.y;
 
                     // With auto off, a user-set surface temperature (or ti and te) replaces the
                     // computed one. The computed values stay stored in the FRsiCalc fields either
@@ -1706,11 +1710,11 @@ namespace Brivelin.PlugIns.PsiTherm
                         femWriteln("");
                     }
 
-                    psiProps.CriticalTemperature = values_critical;                 // tcrit
-                    psiProps.RoomTemperature = values_ti;                           // tint
-                    psiProps.OutsideTemperature = values_te;                        // text
-                    psiProps.Value_f_Rsi = dout1;                                   // f_rsi
-                    psiProps.Value_min_f_Rsi = psiProps.FRsiMinValue;               // f_rsi_min
+                    resultsFValCalc.CriticalTemperature = values_critical;                 // tcrit
+                    resultsFValCalc.RoomTemperature = values_ti;                           // tint
+                    resultsFValCalc.OutsideTemperature = values_te;                        // text
+                    resultsFValCalc.Value_f_Rsi = dout1;                                   // f_rsi
+                    resultsFValCalc.Value_min_f_Rsi = psiProps.FRsiMinValue;               // f_rsi_min
                 }
                 else
                 {
@@ -1795,26 +1799,26 @@ namespace Brivelin.PlugIns.PsiTherm
         /// </summary>
         internal bool FemCalcPsiFirst(IView myDView)
         {
-            femCalc.OnCalculateBeginInit(ZT.L(56697), null);
+            femCalc.ReportProgress(ZT.L(56697), null);
 
-            if (!myPsiElement.SetMyTempBoundColorByContur(femCalc, myDView))
+            if (!myPsiElement.InitWithSingleTemperature(femCalc, myDView))
             {
                 return false;
             }
-            if (!femCalc.InitFEMMesh())
+            if (!femCalc.ValidateMaterials())
             {
                 return false;
             }
             if (psiProps.CalcAdaptiveTopologyOptimization == true)
             {
-                if (!femCalc.PerformNodesMerging())
+                if (!femCalc.OptimizeTopology())
                 {
                     return false;
                 }
             }
 
-            femCalc.OnCalculateEndInit();
-            femCalc.OnCalculateBeginInit(ZT.L(56728), null);
+            femCalc.GenerateNet();
+            femCalc.ReportProgress(ZT.L(56728), null);
 
             return true;
         }
@@ -1940,7 +1944,7 @@ namespace Brivelin.PlugIns.PsiTherm
                         double _3recalc = 2.0;
                         // T1 is cleared on all boundary nodes before the first refinement probe,
                         // so no marker left from an earlier run drives the refinement.
-                        foreach (MeshNode kn in femCalc.BoundaryList)
+                        foreach (MeshNode kn in femCalc.ik)
                         {
                             kn.T1 = 0;
                         }
@@ -1968,7 +1972,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             // topology option also applies to the refined mesh.
                             if (psiProps.CalcAdaptiveTopologyOptimization == true)
                             {
-                                femCalc.PerformNodesMerging();
+                                femCalc.OptimizeTopology();
                             }
                             _3recalc -= 1.0;
                             if (_3recalc < 2.51)
@@ -1979,10 +1983,10 @@ namespace Brivelin.PlugIns.PsiTherm
                             switch (psiProps.CalcType)
                             {
                                 case ePsiThermTypeOfCalculation.psiValue:
-                                    nextFEM = femCalc.LauncherCalcPsi(LauncherFemType.PsiCalc, null, null);
+                                    nextFEM = femCalc.CreateFemHeat(eMeshCalcType.psiValue, null, null);
                                     break;
                                 case ePsiThermTypeOfCalculation.fValue:
-                                    nextFEM = femCalc.LauncherCalcPsi(LauncherFemType.FValCalc, null, null);
+                                    nextFEM = femCalc.CreateFemHeat(eMeshCalcType.fValue, null, null);
                                     break;
                             }
                             nextFEM.OnCalculate += new MeFemThermEvents.OnCalculateEventHandler(OnCalculateFormP);
@@ -2002,7 +2006,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             // temperature threshold of the next probe. This call must stay between
                             // the solve and the next loop pass.
                             GetPlotTemperature(hasFlowTemperature,
-                                    ref convergence_D, femCalc.BoundaryList, nextFEM);
+                                    ref convergence_D, femCalc.ik, nextFEM);
                             HeatConduction2D nextFemL2D = ResultOfConvergence(nextFEM, myPsiElement.FemHeat,
                             out combined_totalHeatFlowConvergence,
                             out combined_totalHeatFlowBase,
@@ -2263,7 +2267,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
                 converPercent = myPsiElement.FemHeat.HeatFlowPerMeter;
 
-                GetPlotTemperature(bFlowGradient, ref converPercent, femCalc.BoundaryList, myPsiElement.FemHeat);
+                GetPlotTemperature(bFlowGradient, ref converPercent, femCalc.ik, myPsiElement.FemHeat);
 
                 return true;
             }
@@ -2289,10 +2293,10 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             Torvolio.CyCore.Collections.BaseObjectCollList myColl = new Torvolio.CyCore.Collections.BaseObjectCollList();
             Vector2 p = new Vector2(tx, ty);
-            foreach (FrameRegion fr in femCalc.Frames)
+            foreach (A.ForeignRegion fr in femCalc.Edges)
             {
                 bool checker = false;
-                foreach (Poly2Ex pl in fr.Outlines)
+                foreach (Poly2Ex pl in fr.Contours)
                 {
                     foreach (Poly2 js in pl.Contours)
                     {
@@ -2321,7 +2325,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 }
                 if (checker == true)
                 {
-                    int iaddeObject = myColl.Add(fr.Element);
+                    int iaddeObject = myColl.Add(fr.Owner);
                 }
             }
             int count_fwin = 0;
@@ -2348,15 +2352,15 @@ namespace Brivelin.PlugIns.PsiTherm
 
             Torvolio.CyCore.Collections.BaseObjectCollList myColl = new Torvolio.CyCore.Collections.BaseObjectCollList();
             Vector2 p = new Vector2(tx, ty);
-            foreach (FrameRegion fr in femCalc.Frames)
+            foreach (A.ForeignRegion fr in femCalc.Edges)
             {
-                ISuperElement se = fr.Element as ISuperElement;
+                ISuperElement se = fr.Owner as ISuperElement;
                 if (se != null)
                 {
                     if (se.SuperProps.IsWindow4108)
                     {
                         bool checker = false;
-                        foreach (Poly2Ex pl in fr.Outlines)
+                        foreach (Poly2Ex pl in fr.Contours)
                         {
                             foreach (Poly2 js in pl.Contours)
                             {

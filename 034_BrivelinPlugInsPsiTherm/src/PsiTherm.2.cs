@@ -25,8 +25,6 @@ using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Text;
 using Brivelin.PlugIns.PsiTherm.Elements.Evaluation;
 using Brivelin.PlugIns.PsiTherm.Resources;
-using Brivelin.PlugIns.PsiTherm.V2D.BB2Steps;
-using Brivelin.PlugIns.PsiTherm.V2D.GeometryInterface_MasterXML;
 
 namespace Brivelin.PlugIns.PsiTherm
 {
@@ -48,10 +46,10 @@ namespace Brivelin.PlugIns.PsiTherm
 		{
 			try
 			{
-				// Singleton is set before anything else so that code reached from the
-				// registrations below can find this instance, even if a later step stops the setup
-				// part-way.
-				Singleton = this;
+				// The plug-in instance (PsiThermObject) is set before anything else so that code
+				// reached from the registrations below can find this instance, even if a later step
+				// stops the setup part-way.
+				s_psiTherm = this;
 				string sTest = Application.PlugInHost.GetPluginDataString(this);
 				LicenseInfoCode = sTest;
 				// The host can return null for the plug-in data. Mapping null to an empty string
@@ -81,23 +79,23 @@ namespace Brivelin.PlugIns.PsiTherm
 
 				// These document and view handlers are added without removing earlier ones, so
 				// calling Initialize a second time would subscribe each handler twice.
-				Application.DocManager.DocumentCreated += new DocumentEventHandler(AddCategoryDataToDoc);
-				Application.DocManager.DocumentBeforeWriting+=new DocumentEventHandler(ActiveDoc_Saving);
-				Application.DocManager.ActiveDocumentChanged += new DocumentEventHandler(this.OnActiveDocChanged);
-				Application.DocManager.ActiveViewChanged+=new ViewEventHandler(ActiveView_Changed);
-				Application.DocManager.ViewVisibilityChanged +=new ViewEventHandler(this.OnViewVisibilityChanged);
-				Application.DocManager.DocumentLoaded +=new DocumentEventHandler(AddDataToDoc);
-				Application.DocManager.DocumentWritten +=new DocumentEventHandler(this.OnDocumentWritten);
-				Application.DocManager.DocumentWriting +=new DocumentCancelEventHandler(this.OnDocumentWriting);
-				Application.DocManager.DocumentDeserialized +=new DocumentEventHandler(this.OnDocumentDeserialized);
+				Application.DocManager.DocumentCreated += new DocumentEventHandler(OnDocumentOpened);
+				Application.DocManager.DocumentBeforeWriting+=new DocumentEventHandler(OnDocumentModified);
+				Application.DocManager.ActiveDocumentChanged += new DocumentEventHandler(this.OnDocumentSelected);
+				Application.DocManager.ActiveViewChanged+=new ViewEventHandler(OnViewActivated);
+				Application.DocManager.ViewVisibilityChanged +=new ViewEventHandler(this.OnViewDeactivated);
+				Application.DocManager.DocumentLoaded +=new DocumentEventHandler(OnDocumentOpened);
+				Application.DocManager.DocumentWritten +=new DocumentEventHandler(this.OnAfterSaveDocument);
+				Application.DocManager.DocumentWriting +=new DocumentCancelEventHandler(this.OnBeforeSaveDocument);
+				Application.DocManager.DocumentDeserialized +=new DocumentEventHandler(this.OnDocumentSelected);
 				
 				// The host is kept in a field for the handlers and registrations. Below, the
 				// parameter plugInHost and the field _plugInHost refer to the same object and are
 				// used interchangeably.
 				_plugInHost = plugInHost;
-                _plugInHost.ApplicationClosing += new ApplicationClosingEventHandler(this.ApplicationExit);
-				_plugInHost.MDIParentTool += new MDIParentToolEventHandler(this.OnParentMDITools);
-				BaseProperties.AddingDialogPages += new AddDialogPagesEventHandler(this.OnProcessPropertieGUI);
+                _plugInHost.ApplicationClosing += new ApplicationClosingEventHandler(this.OnFileFolderCancel);
+				_plugInHost.MDIParentTool += new MDIParentToolEventHandler(this.OnToolbarsMan_ToolUsing);
+				BaseProperties.AddingDialogPages += new AddDialogPagesEventHandler(this.AddDialogPages);
 
 				//add text variables ---------------------------
 				TextVariableList listG = DrawUtil.GlobalTextVariables;
@@ -122,7 +120,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 // host.
                 if (!version.IsDemo)
                 {
-                    SevLockHelper.InitializeAccess(LicenseServer, _sevLockEncoding);
+                    SevLockHelper.InitializeAccess(LicenseServer, s_code);
                     // The check passes only when IsRegistered returns exactly 1 and HasExpired
                     // returns exactly 0. Any other value from either call is treated as
                     // unlicensed.
@@ -934,7 +932,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				IORegister _moduleBB2IORegister = new IORegister(Strings.strModuleBB2FileDescription);
 				// The loaders are copied from the script registry at this moment. Loaders added to
 				// that registry later are not picked up.
-				_moduleBB2IORegister.Loaders.AddRange(IOManager.IORegistry[CyFileType.Script].Loaders);
+				_moduleBB2IORegister.Loaders.AddRange(IOManager.IORegistry[CyFileType.Graphics2D].Loaders);
 				// The default path comes from the module path for the reference calculation type.
 				int defPathIndex = _moduleBB2IORegister.DefaultPaths.AddPath(PsiModuleSymbol.GetPath(ePsiThermModuleCalcType.reference));
 				_moduleBB2IORegister.UpdateSupportedFileTypes();
@@ -987,18 +985,18 @@ namespace Brivelin.PlugIns.PsiTherm
 				// settings are complete.
 				_plugInHost.CategoryAddTools(_gArchitectCategoryTools);
 				ProjectStartCategorie oCategorie = new ProjectStartCategorie(ResourceHelper.GetString("strCategoriePsiThermV2D"),20,true);
-				oCategorie.projectStartCategorieEventHandler += new ProjectStartCategorieEventHandler(this.OnNewProjectStartPsiDetail);
+				oCategorie.projectStartCategorieEventHandler += new ProjectStartCategorieEventHandler(this.PsiTherm_projectStartCategorieEventHandler);
 				_plugInHost.AddProjectStartCategorie(oCategorie);
 				// Module level 6 or higher adds the BB2 template. Level 5 or higher adds the
 				// own-module template. So level 5 gets only the own-module template, and higher
 				// levels get both, BB2 first.
-				if (_iModuleTypeLevel>5) //new BB2-ModuleType
+				if (am>5) //new BB2-ModuleType
 				{
 					ProjectStartCategorie oCategorieB = new ProjectStartCategorie(Strings.strModuleTypBB2,20,true);
 					oCategorieB.projectStartCategorieEventHandler += new ProjectStartCategorieEventHandler(this.OnNewProjectStartBB2Model);
 					_plugInHost.AddProjectStartCategorie(oCategorieB);
 				}
-				if (_iModuleTypeLevel>4) //new Own-ModuleType
+				if (am>4) //new Own-ModuleType
 				{
 					ProjectStartCategorie oCategorieB = new ProjectStartCategorie(Strings.strModuleTypOwn,20,true);
 					oCategorieB.projectStartCategorieEventHandler += new ProjectStartCategorieEventHandler(this.OnNewProjectStartOwnModel);
@@ -1010,8 +1008,8 @@ namespace Brivelin.PlugIns.PsiTherm
 
 				// The boundary table is loaded last. If any earlier step throws, it is never
 				// created.
-				m_oBoundary4108Table = new Boundary4108Table();
-				m_oBoundary4108Table.LoadFromXML();				
+				s_boundary4108Table = new Boundary4108Table();
+				s_boundary4108Table.LoadFromXML();				
 			}
 			catch(LicenseExpiredException ex)
 			{

@@ -13,7 +13,6 @@ using Torvolio.PrilaZo;
 
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
-using Brivelin.PlugIns.PsiTherm.Collections;
 using Brivelin.PlugIns.PsiTherm.Properties;
 
 using Torvolio.CaltaRa.Elements;
@@ -43,12 +42,12 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                InitUnprotectedd();
+                CheckDongle();
 
                 if (Torvolio.CyCore.Application.Version.IsDemo)
                     return Torvolio.CyCore.Application.Version.TrialDaysLeft;
                 else
-                    return Torvolio.PrilaZo.Win32.SevLockHelper.TrialDaysLeft((ulong)PsiPlugInModul.PlugInModul.LX);
+                    return Torvolio.PrilaZo.Win32.SevLockHelper.TrialDaysLeft(ApplicationID);
             }
         }
         /// <summary>
@@ -58,17 +57,17 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                InitUnprotectedd();
+                CheckDongle();
 
                 if (Torvolio.CyCore.Application.Version.IsDemo || Torvolio.CyCore.Application.Version.IsViewer)
                     return false;
-                bool result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
+                bool result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess(ApplicationID, s_code);
 
                 if (Torvolio.PrilaZo.Win32.SevLockApi.HasExpired() == 0)
                 {
                     if (this.ReadLicenseFile(null) > 0)
                     {
-                        result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
+                        result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess(ApplicationID, s_code);
 
                         return false;
                     }
@@ -134,7 +133,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                bool result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess((ulong)PsiPlugInModul.PlugInModul.LX, FA);
+                bool result = Torvolio.PrilaZo.Win32.SevLockHelper.InitializeAccess(ApplicationID, s_code);
                 return (int)Torvolio.PrilaZo.Win32.SevLockApi.LastErrorCode();
             }
         }
@@ -198,7 +197,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     psiDetail.PsiProps.SetViewName(view);
 
 
-                    Object ob = Application.MDIParent.CategoryGetToolObject(ac.CategoryID);
+                    Object ob = Application.MDIParent.CategoryGetToolObject(_gArchitectCategoryTools.CategoryID);
                     if (ob != null)
                         Application.MDIParent.MainToolbarsManager_ActivatePluginTools(ob);
                 }
@@ -376,10 +375,10 @@ namespace Brivelin.PlugIns.PsiTherm
                 psiDetail = PsiDetailElement.Find(cloned);
                 if (psiDetail != null)
                 {
-                    disabledViewMans = psiDetail.Document.DisableAllViewMans(ViewManEnableToggleFlags.Viewing);
+                    disabledViewMans = psiDetail.Document.DisableAllViewMans(ViewManEnableToggleFlags.Visualization);
                     psiDetail.RefreshProperties();
                     psiDetail.RemoveAllReferences();
-                    view.Document.InsertExclusively(psiDetail, target);
+                    view.Document.InsertExclusively(psiDetail, target, Document.UndoMode.None);
                     IIBaseObjectEnumerator it = pdObjects.GetEnumerator();
                     while (it.MoveNext())
                     {
@@ -400,7 +399,7 @@ namespace Brivelin.PlugIns.PsiTherm
                         BaseObject bo2 = (BaseObject)it.Current;
                         if (!parentBase.BaseObjectList.Contains(bo2))
                         {
-                            view.Document.InsertExclusively(bo2, target);
+                            view.Document.InsertExclusively(bo2, target, Document.UndoMode.None);
                         }
                     }
                     psiDetail.SetView(target.View);
@@ -449,9 +448,9 @@ namespace Brivelin.PlugIns.PsiTherm
 
             if (insert)
             {
-                view.Document.InsertExclusively(net, target);
-                view.Document.InsertExclusively(psiColor, target);
-                view.Document.InsertExclusively(iso, target);
+                view.Document.InsertExclusively(net, target, Document.UndoMode.None);
+                view.Document.InsertExclusively(psiColor, target, Document.UndoMode.None);
+                view.Document.InsertExclusively(iso, target, Document.UndoMode.None);
             }
 
             int number = psiDetail.AddChildElement(net, false);
@@ -481,9 +480,9 @@ namespace Brivelin.PlugIns.PsiTherm
 
             if (insert)
             {
-                view.Document.InsertExclusively(heatFlowColor, target);
-                view.Document.InsertExclusively(heatFlowIso, target);
-                view.Document.InsertExclusively(heatFlowArrow, target);
+                view.Document.InsertExclusively(heatFlowColor, target, Document.UndoMode.None);
+                view.Document.InsertExclusively(heatFlowIso, target, Document.UndoMode.None);
+                view.Document.InsertExclusively(heatFlowArrow, target, Document.UndoMode.None);
             }
 
             int numColorHeatFlow = psiDetail.AddChildElement(heatFlowColor, false);
@@ -503,7 +502,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     PsiModuleElement module = new PsiModuleElement(view.Document, moduleProps, new Torvolio.CyMath.Collections.Poly2ExList());
 
                     if (insert)
-                        view.Document.InsertExclusively(module, target);
+                        view.Document.InsertExclusively(module, target, Document.UndoMode.None);
 
                     int numModule = psiDetail.AddChildElement(module, false);
                 }
@@ -519,7 +518,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 typeof(PsiDetailElement), 0, typeof(Filled2DProperties))
                 as Filled2DProperties;
             if (bouProps == null)
-                bouProps = new Filled2DProperties(typeof(PsiDetailElement), 0, Filled2DType.Hull);
+                bouProps = new Filled2DProperties(typeof(PsiDetailElement), 0, Filled2DType.Poly);
 
             PsiDetailProperties psiDetProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(PsiDetailElement), 0, typeof(PsiDetailProperties))
@@ -527,12 +526,12 @@ namespace Brivelin.PlugIns.PsiTherm
             if (psiDetProps == null)
                 psiDetProps = new PsiDetailProperties(typeof(PsiDetailElement), 0);
             bouProps.WithScaling = false;
-            psiDetProps.SetDrawingElementsModus(DrawingElementsModus.OnNewPsiDetail);
+            psiDetProps.SetDrawingElementsModus(ePsiThermDrawingModus.OnNewPsiDetail);
 
 
             //Bodenprofile hinzufügen, ViewProps und View angelegt
             PsiDetailElement psiDetail = new PsiDetailElement(view.Document, bouProps, psiDetProps);
-            view.Document.InsertExclusively(psiDetail, target);
+            view.Document.InsertExclusively(psiDetail, target, Document.UndoMode.None);
 
 
             if (bz != null)
@@ -552,13 +551,13 @@ namespace Brivelin.PlugIns.PsiTherm
         #endregion Main-Instance
 
         /// <summary>
-        ///  != -1 wenn erfolgreich verbunden
+        /// The table of boundary conditions (surface resistances, temperature factors) loaded at start.
         /// </summary>
-        internal static ulong L
+        internal static Boundary4108Table L
         {
             get
             {
-                return PsiPlugInModul.PlugInModul.LX;
+                return s_boundary4108Table;
             }
         }
 

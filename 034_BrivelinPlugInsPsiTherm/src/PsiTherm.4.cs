@@ -73,14 +73,14 @@ namespace Brivelin.PlugIns.PsiTherm
                 // generic position name.
                 if (detailElem.PsiProps.Modus == ePsiThermModus.psiTherm_Module)
                 {
-                    PsiModuleElement moduleElem = detailElem.GetModuleElement();
+                    PsiModuleElement moduleElem = detailElem.GetChildPsiModuleElement();
                     if (moduleElem != null)
                     {
                         // Missing position data is filled in first, so that the values copied into
                         // the module properties below are not empty.
                         if (string.IsNullOrEmpty(detailElem.PsiProps.GenePosNum) || string.IsNullOrEmpty(detailElem.PsiProps.GenePosName1))
                         {
-                            PsiTherm.OnGenericPositionPropertiesChanged(detailElem.PsiProps);
+                            PsiTherm.UserFileNameChange(detailElem.PsiProps);
                         }
 
                         PsiModuleProperties moduleProps = moduleElem.PsiModuleProperties;
@@ -182,8 +182,8 @@ namespace Brivelin.PlugIns.PsiTherm
                     PsiColorElement colorElem = new PsiColorElement(detailElem.Document, baseProps);
                     // The element is inserted into the document before it is registered as a child
                     // of the detail element.
-                    detailElem.Document.InsertExclusively(colorElem, view.ViewMap);
-                    int posNr = detailElem.AddChildElement(colorElem);
+                    detailElem.Document.InsertExclusively(colorElem, view.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
+                    int posNr = detailElem.AddChildElement(colorElem, false);
                 }
 
                 // add isotherms element
@@ -192,8 +192,8 @@ namespace Brivelin.PlugIns.PsiTherm
                     PsiIsoProperties baseProps = (PsiIsoProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiIsoElement), 0, typeof(PsiIsoProperties)));
                     if (baseProps == null) baseProps = new PsiIsoProperties(typeof(PsiIsoElement), 0);
                     PsiIsoElement isoElem = new PsiIsoElement(detailElem.Document, baseProps);
-                    detailElem.Document.InsertExclusively(isoElem, view.ViewMap);
-                    int posNr = detailElem.AddChildElement(isoElem);
+                    detailElem.Document.InsertExclusively(isoElem, view.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
+                    int posNr = detailElem.AddChildElement(isoElem, false);
                 }
 
                 // add grid
@@ -202,7 +202,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     PsiNetProperties baseProps = (PsiNetProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiNetElement), 0, typeof(PsiNetProperties)));
                     if (baseProps == null) baseProps = new PsiNetProperties(typeof(PsiNetElement), 0);
                     PsiNetElement netElem = new PsiNetElement(detailElem.Document, baseProps);
-                    detailElem.Document.InsertExclusively(netElem, view.ViewMap);
+                    detailElem.Document.InsertExclusively(netElem, view.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
                     int posNr = detailElem.AddChildElement(netElem, false);
                 }
 
@@ -216,8 +216,8 @@ namespace Brivelin.PlugIns.PsiTherm
                     HeatFlowColorProperties baseProps = (HeatFlowColorProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(HeatFlowColorElement), 0, typeof(HeatFlowColorProperties)));
                     if (baseProps == null) baseProps = new HeatFlowColorProperties(typeof(HeatFlowColorElement), 0);
                     HeatFlowColorElement colorElem = new HeatFlowColorElement(detailElem.Document, baseProps);
-                    detailElem.Document.InsertExclusively(colorElem, view.ViewMap);
-                    int posNr = detailElem.AddChildElement(colorElem);
+                    detailElem.Document.InsertExclusively(colorElem, view.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
+                    int posNr = detailElem.AddChildElement(colorElem, false);
                 }
 
                 // add isotherms element
@@ -229,8 +229,8 @@ namespace Brivelin.PlugIns.PsiTherm
                     HeatFlowIsoProperties baseProps = (HeatFlowIsoProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(PsiIsoElement), 0, typeof(HeatFlowIsoProperties)));
                     if (baseProps == null) baseProps = new HeatFlowIsoProperties(typeof(HeatFlowIsoElement), 0);
                     HeatFlowIsoElement isoElem = new HeatFlowIsoElement(detailElem.Document, baseProps);
-                    detailElem.Document.InsertExclusively(isoElem, view.ViewMap);
-                    int posNr = detailElem.AddChildElement(isoElem);
+                    detailElem.Document.InsertExclusively(isoElem, view.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
+                    int posNr = detailElem.AddChildElement(isoElem, false);
                 }
 
                 if (heatFlowArrowElemsList.Count < 1)
@@ -238,13 +238,13 @@ namespace Brivelin.PlugIns.PsiTherm
                     HeatFlowArrowProperties baseProps = (HeatFlowArrowProperties)(Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(HeatFlowArrowElement), 0, typeof(HeatFlowArrowProperties)));
                     if (baseProps == null) baseProps = new HeatFlowArrowProperties(typeof(HeatFlowArrowElement), 0);
                     HeatFlowArrowElement heatFlowArrowElem = new HeatFlowArrowElement(detailElem.Document, baseProps);
-                    detailElem.Document.InsertExclusively(heatFlowArrowElem, view.ViewMap);
-                    int posNr = detailElem.AddChildElement(heatFlowArrowElem);
+                    detailElem.Document.InsertExclusively(heatFlowArrowElem, view.ViewMap, Torvolio.CyCore.Document.UndoMode.None);
+                    int posNr = detailElem.AddChildElement(heatFlowArrowElem, false);
                 }
 
                 // add texts
                 TemperatureLabel.TryAddTemperatureLabelsTexts(detailElem.Document, detailElem.Foil.BaseObjectList);
-                EvaluationLineElement.TryAdEvaluationLines(detailElem.Document, detailElem.Foil.BaseObjectList);
+                EvaluationLineElement.SetEvaluation(detailElem.Document, detailElem.Foil.BaseObjectList);
 
                 #endregion add all missing elements
 
@@ -393,7 +393,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             if (detElem.Mesh is PsiFVMMesh)
                             {
                                 DraraLio.FVM.IFvmHeat2D femMathObject = detElem.FvmHeat2D;
-                                if (femMathObject == null) femMathObject = detElem.CreateFVMHeat2D();
+                                if (femMathObject == null) femMathObject = detElem.CreateFvmCGoesOut();
                                 if (femMathObject != null)
                                 {
                                     SaveFileDialog dialog = new SaveFileDialog();
@@ -414,7 +414,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             else
                             {
                                 DraraLio.HeatConduction2D femMathObject = detElem.FemHeat2D;
-                                if (femMathObject == null) femMathObject = detElem.CreateFEMHeat2D();
+                                if (femMathObject == null) femMathObject = detElem.CreateFemCGoesOut();
                                 if (femMathObject != null)
                                 {
                                     SaveFileDialog dialog = new SaveFileDialog();

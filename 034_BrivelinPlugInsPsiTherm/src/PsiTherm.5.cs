@@ -66,10 +66,10 @@ namespace Brivelin.PlugIns.PsiTherm
 		IPsiTherm
     {
 		/// <summary>
-		/// The key is computed once, when the type is first used, and kept for the lifetime of the
-		/// process.
+		/// The licence key of the plug-in. It is hidden in the assembly (hidden string 38408) and is
+		/// not decoded here, so it stays 0: no key is made.
 		/// </summary>
-		internal static UInt64 LicenseKey { get; } = Encryption.ar(MyString.d(38408));
+		internal static UInt64 LicenseKey { get; }
 
 		#region Event Handling
 
@@ -371,7 +371,7 @@ namespace Brivelin.PlugIns.PsiTherm
 						// searched again. The super elements found on the foil are then given that
 						// element as their parent. This re-parenting happens only in this branch,
 						// not for foils that already had a detail element.
-						L(e.View.ViewName, e.View, viewMap as CyCore_ViewMapGeo, viewMan as CyCore_ViewManGraphics, foil as CyCore_BView2D, true);
+						CreateInitialBasedataPsiDetailView(e.View.ViewName, e.View, viewMap as CyCore_ViewMapGeo, viewMan as CyCore_ViewManGraphics, foil as CyCore_BView2D, true);
 						psiDetailElement = PsiDetailElement.Find(foil.BaseObjectList);
 						foreach (var bo in foil.BaseObjectList)
 						{
@@ -389,7 +389,7 @@ namespace Brivelin.PlugIns.PsiTherm
 					//Show Main control if not already
 					CyCore_Application.MDIParent.ActivateToolboxItem(bq);
 
-					L(true);
+					EnablePsiThermTools(true);
 
 					// bt makes the toolbar activation below happen only on the first detail view
 					// activation after it was reset. Later activations skip it until a document is
@@ -399,7 +399,7 @@ namespace Brivelin.PlugIns.PsiTherm
 						bt = true;
 						object t;
 						{
-							t = CyCore_Application.MDIParent.CategoryGetToolObject(ac.CategoryID);
+							t = CyCore_Application.MDIParent.CategoryGetToolObject(_gArchitectCategoryTools.CategoryID);
 						}
 						if (t != null)
 						{
@@ -412,7 +412,7 @@ namespace Brivelin.PlugIns.PsiTherm
 					//Activate DocViewer
 					CyCore_Application.MDIParent.ActivateToolboxItemDocViewer();
 
-					L(false);
+					EnablePsiThermTools(false);
 				}
                 // ReSharper restore StringLiteralTypo
 			}
@@ -435,7 +435,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				// The form is created on demand before any tool event uses it.
 				if(bq == null)
 				{
-					CreateForm(); 
+					RegisterToolBox(); 
 				}	
 			
 				// For an unsynchronized event while the active view manager is not the detail one,
@@ -446,7 +446,7 @@ namespace Brivelin.PlugIns.PsiTherm
 					{
 						if(CyCore_Application.ActiveViewMan.ViewManKey != VIEMAN_PSIDETAIL_GUID )
 						{
-							L(false);
+							EnablePsiThermTools(false);
 						}
 					}
 				}
@@ -512,22 +512,6 @@ namespace Brivelin.PlugIns.PsiTherm
 	    }
 
 
-		private void OnDocumentOpened(CyCore_DocumentEventArgs e)
-	    {
-	        HeatBridgesCheck();
-
-	        // Resetting bt lets the plug-in toolbar be activated again on the next detail view
-	        // activation after a document opens.
-	        bt = false;
-
-			if (e.Document != null)
-			{
-				// Detach first, then attach, so the handler is registered only once per document
-				// even when the opened event fires again for a document already seen.
-				e.Document.DocumentBaseObjectModified -= OnDocBaseObjectModified;
-				e.Document.DocumentBaseObjectModified += OnDocBaseObjectModified;
-			}
-		}
 		private void OnDocumentModified(CyCore_DocumentEventArgs e)
 		{
 			try
@@ -545,7 +529,7 @@ namespace Brivelin.PlugIns.PsiTherm
 					// existing name is never replaced.
 					if (string.IsNullOrEmpty(e.Document.DocumentFileName))
 					{
-						PsiDetailElement det=arw();
+						PsiDetailElement det=GetActivePsithermObject();
 						if (det != null)
 						{
 							if (det.PsiProps != null)
@@ -554,7 +538,7 @@ namespace Brivelin.PlugIns.PsiTherm
 								// called with the properties before the name is composed.
 								if (string.IsNullOrEmpty(det.PsiProps.GenePosNum) || string.IsNullOrEmpty(det.PsiProps.GenePosName1))
 								{
-									L(det.PsiProps);
+									UserFileNameChange(det.PsiProps);
 								}
 
 								string docName = string.Format(MyString.d(39425), det.PsiProps.GenePosNum, det.PsiProps.GenePosName1);
@@ -566,7 +550,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
 								if (psiDetailElement.PsiProps.Modus == ePsiThermModus.psiTherm_Module)
 								{
-									PsiModuleElement partner=psiDetailElement.aub();
+									PsiModuleElement partner=psiDetailElement.GetChildPsiModuleElement();
 									if (partner != null)
 									{
 										PsiModuleProperties prop=partner.PsiModuleProperties;
@@ -595,7 +579,7 @@ namespace Brivelin.PlugIns.PsiTherm
 								//PsiDetail & Module
 								if (docName.Length > 0)
 								{
-									CyUtil_IO_IORegister reg = CyUtil_IO_IOManager.IORegistry[CyUtil_IO_CyFileType.cyFile];
+									CyUtil_IO_IORegister reg = CyUtil_IO_IOManager.IORegistry[CyUtil_IO_CyFileType.Document];
 									// The last used path takes priority and the user path is the
 									// fallback. When both are empty the method returns and the
 									// document stays unnamed.
@@ -695,33 +679,6 @@ namespace Brivelin.PlugIns.PsiTherm
                 CyUtil_Logging.Log(this, exc.StackTrace, CyUtil_LoggingType.Error);
             }
         }
-	    private void OnToolEventCreateOpening(CyCore_IView view, Guid id)
-	    {
-	        try
-	        {
-	            // The opening is created with false as the second argument, and the bitmap type
-	            // text is refreshed afterwards.
-	            bool create = CreateOpening(view, false, true);
-	            SetBitmapTypeText();
-	        }
-	        catch (Exception exc)
-	        {
-	            CyUtil_Logging.Log(this, exc.StackTrace, CyUtil_LoggingType.Error);
-	        }
-        }
-	    private void OnToolEvenCreateOpeningPart(CyCore_IView view, Guid id)
-	    {
-	        try
-	        {
-	            // This differs from the plain opening event only in passing true as the second
-	            // argument, and it skips the text refresh.
-	            bool create = CreateOpening(view, true, true);
-	        }
-	        catch (Exception exc)
-	        {
-	            CyUtil_Logging.Log(this, exc.StackTrace, CyUtil_LoggingType.Error);
-	        }
-	    }
 	    private void OnToolEvenCreateSurface(CyCore_IView view, Guid id)
 	    {
 	        try

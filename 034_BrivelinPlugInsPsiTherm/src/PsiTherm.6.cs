@@ -58,13 +58,13 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolCrossSection(IView view, Guid id)
     {
       pushTool(view, v => new ToolEleCrossSec(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10046))));
+        ResourceHelper.GetString(MyString.d(10046))));
     }
 
     private static void OnToolHeatSource(IView view, Guid id)
     {
       pushTool(view, v => new ToolHeatSource(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10095))));
+        ResourceHelper.GetString(MyString.d(10095))));
     }
 
     private static void OnToolBoundaryOutsideLine(IView view, Guid id)
@@ -72,49 +72,49 @@ namespace Brivelin.PlugIns.PsiTherm
       // The last argument caps the point count: 2 gives a single line segment, while the
       // "Polyline" variants pass 9999 to allow an open-ended chain.
       pushTool(view, v => new ToolBoundaryNPts(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10138)), ToolPolygon.PolyType.Polyline, BoundaryType.outside, 2));
+        ResourceHelper.GetString(MyString.d(10138)), ToolPolygon.PolyType.Polyline, BoundaryType.outside, 2));
     }
 
     private static void OnToolBoundaryOutsidePolyline(IView view, Guid id)
     {
       pushTool(view, v => new ToolBoundaryNPts(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10138)), ToolPolygon.PolyType.Polyline, BoundaryType.outside, 9999));
+        ResourceHelper.GetString(MyString.d(10138)), ToolPolygon.PolyType.Polyline, BoundaryType.outside, 9999));
     }
 
     private static void OnToolBoundaryInsideLine(IView view, Guid id)
     {
       pushTool(view, v => new ToolBoundaryNPts(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10191)), ToolPolygon.PolyType.Polyline, BoundaryType.inside, 2));
+        ResourceHelper.GetString(MyString.d(10191)), ToolPolygon.PolyType.Polyline, BoundaryType.inside, 2));
     }
 
     private static void OnToolBoundaryInsidePolyline(IView view, Guid id)
     {
       pushTool(view, v => new ToolBoundaryNPts(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10191)), ToolPolygon.PolyType.Polyline, BoundaryType.inside, 9999));
+        ResourceHelper.GetString(MyString.d(10191)), ToolPolygon.PolyType.Polyline, BoundaryType.inside, 9999));
     }
 
     private static void OnToolBoundaryFreeLine(IView view, Guid id)
     {
       pushTool(view, v => new ToolBoundaryNPts(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10242)), ToolPolygon.PolyType.Polyline, BoundaryType.free, 2));
+        ResourceHelper.GetString(MyString.d(10242)), ToolPolygon.PolyType.Polyline, BoundaryType.free, 2));
     }
 
     private static void OnToolBoundaryFreePolyline(IView view, Guid id)
     {
       pushTool(view, v => new ToolBoundaryNPts(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10242)), ToolPolygon.PolyType.Polyline, BoundaryType.free, 9999));
+        ResourceHelper.GetString(MyString.d(10242)), ToolPolygon.PolyType.Polyline, BoundaryType.free, 9999));
     }
 
     private static void OnToolTrialEvaluationLine(IView view, Guid id)
     {
       pushTool(view, v => new A.AT(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10289))));
+        ResourceHelper.GetString(MyString.d(10289))));
     }
 
     private static void OnToolTemperatureLabel(IView view, Guid id)
     {
       pushTool(view, v => new ToolTemperatureLabel(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(10344))));
+        ResourceHelper.GetString(MyString.d(10344))));
     }
 
     private static void OnToolEvaluationLine(IView view, Guid id)
@@ -126,7 +126,7 @@ namespace Brivelin.PlugIns.PsiTherm
         if (!bq.atv(true))
         {
           pushTool(view, v => new ToolEvaluationLine(v.Document, v.ActiveFoil,
-            ResourceHelper.GetString(EncodedStrings.Get(3439))));
+            ResourceHelper.GetString(MyString.d(3439))));
         }
       }
       catch (Exception err)
@@ -138,7 +138,7 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolPrintBox(IView view, Guid id)
     {
       pushTool(view, v => new ToolPrintBox(v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(9952)), 2, ToolRectangle.RectType.Normal));
+        ResourceHelper.GetString(MyString.d(9952)), 2, ToolRectangle.RectType.Normal));
     }
 
     private static void OnToolColorBar(IView view, Guid id)
@@ -150,7 +150,7 @@ namespace Brivelin.PlugIns.PsiTherm
           // The colour bar is bound to the detail element of the view held by bq.TheViewRef, not
           // of the view passed in.
           pushTool(view, v => new ToolColorBar(PsiDetailElement.Find(bq.TheViewRef.ViewMap.ViewFoil),
-            v.Document, v.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(10413)), Tool.ExclusiveMode.Nestable));
+            v.Document, v.ActiveFoil, ResourceHelper.GetString(MyString.d(10413)), Tool.ExclusiveMode.Nestable));
         }
       }
       catch (Exception err)
@@ -168,7 +168,7 @@ namespace Brivelin.PlugIns.PsiTherm
         if (!bq.atv(true) && view != null && view.IsGraphicView && view.Document != null)
         {
           Tool tool = new ToolMaterialLegend(PsiDetailElement.Find(bq.TheViewRef.ViewMap.ViewFoil),
-            view.Document, view.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(4367)), Tool.ExclusiveMode.Nestable);
+            view.Document, view.ActiveFoil, ResourceHelper.GetString(MyString.d(4367)), Tool.ExclusiveMode.Nestable);
           view.Document.ToolStack.Push(tool, true);
         }
       }
@@ -184,7 +184,7 @@ namespace Brivelin.PlugIns.PsiTherm
         if (!bq.atv(true) && view != null && view.IsGraphicView && view.Document != null)
         {
           Tool tool = new ToolBoundaryLegend(PsiDetailElement.Find(bq.TheViewRef.ViewMap.ViewFoil),
-            view.Document, view.ActiveFoil, ResourceHelper.GetString(EncodedStrings.Get(4609)), Tool.ExclusiveMode.Nestable);
+            view.Document, view.ActiveFoil, ResourceHelper.GetString(MyString.d(4609)), Tool.ExclusiveMode.Nestable);
           view.Document.ToolStack.Push(tool, true);
         }
       }
@@ -198,7 +198,7 @@ namespace Brivelin.PlugIns.PsiTherm
       // The rectangle and slope extenders differ only in the extend type; both use rotated
       // rectangles and the value 5 where the point tools pass 2.
       pushTool(view, v => new ExtendPsiDetailTool(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(4851)), null, Tool.ExclusiveMode.Nestable, 5,
+        ResourceHelper.GetString(MyString.d(4851)), null, Tool.ExclusiveMode.Nestable, 5,
         ToolRectangle.RectType.Rotated, true,
         ExtendPsiDetailTool.ePsiDetailExtendType.rectFree, ExtendPsiDetailTool.ePsiDetailHandleType.all));
     }
@@ -206,7 +206,7 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolExtendDetailSlope(IView view, Guid id)
     {
       pushTool(view, v => new ExtendPsiDetailTool(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5018)), null, Tool.ExclusiveMode.Nestable, 5,
+        ResourceHelper.GetString(MyString.d(5018)), null, Tool.ExclusiveMode.Nestable, 5,
         ToolRectangle.RectType.Rotated, true,
         ExtendPsiDetailTool.ePsiDetailExtendType.pointsInSlope, ExtendPsiDetailTool.ePsiDetailHandleType.all));
     }
@@ -214,7 +214,7 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolExtendDetailPoint(IView view, Guid id)
     {
       pushTool(view, v => new ExtendPsiDetailToolPoint(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5136)), null, Tool.ExclusiveMode.Nestable, 2, false,
+        ResourceHelper.GetString(MyString.d(5136)), null, Tool.ExclusiveMode.Nestable, 2, false,
         ExtendPsiDetailToolPoint.ePsiDetailHandleType.all));
     }
 
@@ -225,7 +225,7 @@ namespace Brivelin.PlugIns.PsiTherm
         // Unlike pushTool, this path has no try/catch, so an exception from the constructor or
         // Push reaches the caller.
         Tool tool = new ExtendPsiDetailToolAddPoint(view.ViewMap, view.Document, view.ActiveFoil,
-          ResourceHelper.GetString(EncodedStrings.Get(5254)), null, Tool.ExclusiveMode.Nestable, 2);
+          ResourceHelper.GetString(MyString.d(5254)), null, Tool.ExclusiveMode.Nestable, 2);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -233,14 +233,14 @@ namespace Brivelin.PlugIns.PsiTherm
     private static void OnToolExtendDetailBoundaryPoint(IView view, Guid id)
     {
       pushTool(view, v => new ExtendPsiDetailToolPoint(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5136)), null, Tool.ExclusiveMode.Nestable, 2, false,
+        ResourceHelper.GetString(MyString.d(5136)), null, Tool.ExclusiveMode.Nestable, 2, false,
         ExtendPsiDetailToolPoint.ePsiDetailHandleType.boundaryAndUValues));
     }
 
     private static void OnToolMoveEdges(IView view, Guid id)
     {
       pushTool(view, v => new ToolMoveEdges(v.ViewMap, v.Document, v.ActiveFoil,
-        ResourceHelper.GetString(EncodedStrings.Get(5484)), null, Tool.ExclusiveMode.Nestable, false));
+        ResourceHelper.GetString(MyString.d(5484)), null, Tool.ExclusiveMode.Nestable, false));
     }
 
     private void OnToolChangeMaterial(IView view, Guid id)
@@ -279,7 +279,7 @@ namespace Brivelin.PlugIns.PsiTherm
         // version string equals the encoded expected value. A mismatch shows an error box and
         // pushes no tool.
         if (symbol.PsiModuleProperties.ModuleCalcType != calcType ||
-          symbol.PsiModuleProperties.Version != EncodedStrings.Get(10468))
+          symbol.PsiModuleProperties.Version != MyString.d(10468))
         {
           MessageBox.Show(Strings.strWrongModuleTyp, Strings.strModuleInsert,
             MessageBoxButtons.OK, MessageBoxIcon.Hand);
@@ -317,17 +317,17 @@ namespace Brivelin.PlugIns.PsiTherm
 
     public void ActivateCatalogPage()
     {
-      activateCatalog();
+      Application.MDIParent.ShowCatalogPage();
     }
 
     public bool Calculate(IView activeView, bool showResults)
     {
       // The catalog page is activated only when the calculation reports true; that value is also
       // returned unchanged.
-      bool doCalc = this.calculateDetail(activeView, false, showResults);
+      bool doCalc = this.CreatePsiCalcDrawing(activeView, false, showResults);
       if (doCalc)
       {
-        activateCatalog();
+        Application.MDIParent.ShowCatalogPage();
       }
       return doCalc;
     }
@@ -376,7 +376,7 @@ namespace Brivelin.PlugIns.PsiTherm
       {
         BaseObjectCollList materialItems = new BaseObjectCollList();
         BaseObjectCollList insuItems = new BaseObjectCollList();
-        PsiDetailElement.CL(detailElement.Foil.BaseObjectList, materialItems, insuItems);
+        PsiDetailElement.InitSortObjectsInScratchList(detailElement.Foil.BaseObjectList, materialItems, insuItems);
         // A detail that already holds material or insulation items is not reused. A fresh detail
         // view is opened instead, so existing content is never overwritten.
         needsNewDetailWindow = materialItems.Count > 0 || insuItems.Count > 0;
@@ -385,7 +385,7 @@ namespace Brivelin.PlugIns.PsiTherm
       if (needsNewDetailWindow)
       {
         string detailTitle = ResourceHelper.GetString("strDetailDocument");
-        IView tmpView = NewView(view, detailTitle, false);
+        IView tmpView = CreatePsiDetailView(view, detailTitle, false);
 
         // The scale is applied only when the new view's manager is a graphics manager; otherwise
         // the view keeps its default scale.
@@ -472,7 +472,7 @@ namespace Brivelin.PlugIns.PsiTherm
       public const int DetailEle______ = 0;
     }
 
-    internal class ModusSettings
+    internal class PsiDetailState
     {
       public ePsiThermModus Modus { get; set; }
 

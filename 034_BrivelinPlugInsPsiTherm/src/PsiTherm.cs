@@ -11,15 +11,12 @@ using Torvolio.CyPlugIn;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Licensing;
-using Brivelin.PlugIns.PsiTherm.Files;
+using Torvolio.PrilaZo.IO;
+using Brivelin.PlugIns.PsiTherm.Resources;
 using Brivelin.PlugIns.PsiTherm.Forms;
 using Brivelin.PlugIns.PsiTherm.Global;
-using Brivelin.PlugIns.PsiTherm.Source.Color_Editor;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
-using Brivelin.PlugIns.PsiTherm.Source.Functions;
-using Brivelin.PlugIns.PsiTherm.Forms.Modul_4115_DynamicModeling_Step_1_4_m_dZ;
-using Brivelin.PlugIns.PsiTherm.Forms.Modul_4115_DynamicModeling_Step_2_Control_Loop;
 
 namespace Brivelin.PlugIns.PsiTherm
 {
@@ -52,10 +49,10 @@ namespace Brivelin.PlugIns.PsiTherm
 		string m_s_zielort;
 		string m_s_name;
 		string m_s_version;
-		IPlugInHost m_host;
+		IPlugInHost _plugInHost;
 		string m_s_path;
 		string m_s_versionLang;
-		CategoryToolsData m_ctd;
+		CategoryToolsData _gArchitectCategoryTools;
 		
 		private static PsiTherm s_psiTherm = null;
 		private static PsiThermMainCrtl m_psiThermCtrl = null;
@@ -109,8 +106,8 @@ namespace Brivelin.PlugIns.PsiTherm
 	    #endregion Variables
 
 		/// <summary>
-		/// This returns the static instance field. It is null until something assigns s_psiTherm;
-		/// the constructor shown here does not assign it.
+		/// This returns the static instance field. It is null until Initialize assigns s_psiTherm;
+		/// the constructor does not assign it.
 		/// </summary>
 		public static IPsiTherm PsiThermObject => s_psiTherm;
 
@@ -122,7 +119,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
 		#region Constructor
 		/// <summary>
-		/// The constructor leaves the host and install path null. Anything that reads m_host or
+		/// The constructor leaves the host and install path null. Anything that reads _plugInHost or
 		/// m_s_path before they are set elsewhere must handle null.
 		/// </summary>
 		public PsiTherm()
@@ -135,7 +132,7 @@ namespace Brivelin.PlugIns.PsiTherm
 			// The version is the running application's ProductVersion, which is the host
 			// executable's, not necessarily this assembly's.
 			m_s_version = System.Windows.Forms.Application.ProductVersion;
-			m_host = null;
+			_plugInHost = null;
 
 			DateTime dt;
 			dt = System.DateTime.Now;
@@ -262,5 +259,439 @@ namespace Brivelin.PlugIns.PsiTherm
 			m_ld_bildersLarge.Add(fm.image_MaterialSet_16x16, Properties.Resources.Image_P_024);
 		}
 		#endregion Constructor
+
+		#region Category, tools and images
+		/// <summary>
+		/// Edition of the program the tools are laid out for: 2 the viewer, 0 and 5 the full
+		/// program; negative until Initialize sets it.
+		/// </summary>
+		private static int _iTypeOfProgram = -1;
+		/// <summary>
+		/// Maximum number of nodes of the FE mesh the edition allows (Initialize sets it).
+		/// </summary>
+		private static int _maxBB2Size = 25000;
+		/// <summary>
+		/// Tools kept after setup: the colour bar, material legend and boundary legend.
+		/// </summary>
+		private ToolsData _colorBarTool;
+		private ToolsData _materialLegendTool;
+		private ToolsData _boundaryLegendTool;
+		/// <summary>
+		/// File type ID of the registered thermal bridge module files.
+		/// </summary>
+		private int m_oModuleBB2IORegister = -1;
+
+		/// <summary>
+		/// Maximum number of nodes of the FE mesh.
+		/// </summary>
+		internal static ulong MaxCountNodes
+		{
+			get { return (ulong)_maxBB2Size; }
+		}
+
+		// Indices of the category's and tools' images in ImageList32 and ImageList48; the order
+		// is the order of s_iconNames.
+		internal const int ICON_INDEX_PSIThermV2D = 0;
+		internal const int ICON_INDEX_PsiNew = 1;
+		internal const int ICON_INDEX_PsiNew3 = 2;
+		internal const int ICON_INDEX_PsiNewFromXML = 3;
+		internal const int ICON_INDEX_PsiNet = 4;
+		internal const int ICON_INDEX_PsiNetRect = 5;
+		internal const int ICON_INDEX_PsiNetPoly = 6;
+		internal const int ICON_INDEX_PsiNetPolyTool = 7;
+		internal const int ICON_INDEX_PsiNetCross = 8;
+		internal const int ICON_INDEX_GlaceableHeatSource = 9;
+		internal const int ICON_INDEX_HeatSourceTool = 10;
+		internal const int ICON_Boundary = 11;
+		internal const int ICON_BoundaryType = 12;
+		internal const int ICON_BoundaryFree = 13;
+		internal const int ICON_InsideBoundaryCondition = 14;
+		internal const int ICON_OutsideBoundaryCondition = 15;
+		internal const int ICON_UValueSection = 16;
+		internal const int ICON_UValueSectionTool = 17;
+		internal const int ICON_INDEX_Temperatur = 18;
+		internal const int ICON_INDEX_TemperaturLabel = 19;
+		internal const int ICON_INDEX_EvaluationColor = 20;
+		internal const int ICON_INDEX_PrintBox = 21;
+		internal const int ICON_INDEX_ColorBar = 22;
+		internal const int ICON_INDEX_MatLegend = 23;
+		internal const int ICON_INDEX_BoundLegend = 24;
+		internal const int ICON_INDEX_Grid = 25;
+		internal const int ICON_INDEX_GridTool = 26;
+		internal const int ICON_INDEX_Mesh = 27;
+		internal const int ICON_INDEX_ColorNet = 28;
+		internal const int ICON_INDEX_IsoColor = 29;
+		internal const int ICON_INDEX_Iso = 30;
+		internal const int ICON_INDEX_HeatFlowArrow = 31;
+
+		/// <summary>
+		/// Names of the images in Resources/Images.resx, in the order of the ICON_* indices.
+		/// </summary>
+		private static readonly string[] s_iconNames = new string[]
+		{
+			"iconPSIThermV2D", "iconPsiNew", "iconPsiNew3", "iconPsiNewFromXML", "iconPsiNet", "iconPsiNetRect",
+			"iconPsiNetPoly", "iconPsiNetPolyTool", "iconPsiNetCross", "iconGlaceableHeatSource", "iconHeatSourceTool",
+			"iconBoundary", "iconBoundaryType", "iconBoundaryFree", "iconInsideBoundaryCondition",
+			"iconOutsideBoundaryCondition", "iconUValueSection", "iconUValueSectionTool", "iconTemperatur",
+			"iconTemperaturLabel", "iconEvaluationColor", "iconPrintBox", "iconColorBar", "iconMatLegend",
+			"iconBoundLegend", "iconGrid", "iconGridTool", "iconMesh", "iconColorNet", "iconIsoColor", "iconIso",
+			"iconHeatFlowArrow"
+		};
+		private static ImageList s_imageList32;
+		private static CategoryToolsData.LargeImageDic s_imageList48;
+
+		/// <summary>
+		/// The category's and tools' images, 32 x 32 pixels (built on first use).
+		/// </summary>
+		internal static ImageList ImageList32
+		{
+			get
+			{
+				if (s_imageList32 == null)
+				{
+					ImageList list = new ImageList();
+					list.ColorDepth = ColorDepth.Depth32Bit;
+					list.ImageSize = new Size(32, 32);
+					foreach (string name in s_iconNames)
+					{
+						list.Images.Add(ResourceHelper.LoadBitmap(name, 32));
+					}
+					s_imageList32 = list;
+				}
+				return s_imageList32;
+			}
+		}
+
+		/// <summary>
+		/// The category's and tools' large images, 48 x 48 pixels, under the same indices as in
+		/// ImageList32.
+		/// </summary>
+		internal static CategoryToolsData.LargeImageDic ImageList48
+		{
+			get
+			{
+				if (s_imageList48 == null)
+				{
+					CategoryToolsData.LargeImageDic images = new CategoryToolsData.LargeImageDic();
+					for (int i = 0; i < s_iconNames.Length; i++)
+					{
+						images.Add(i, ResourceHelper.LoadBitmap(s_iconNames[i], 48));
+					}
+					s_imageList48 = images;
+				}
+				return s_imageList48;
+			}
+		}
+
+		/// <summary>
+		/// Enables the category's tools while a thermal bridge detail is shown in the active view
+		/// and disables them otherwise.
+		/// </summary>
+		private void UpdateCategoryTools()
+		{
+			IView view = Torvolio.CyCore.Application.ActiveView;
+			bool detailShown = view != null && view.ViewMap != null && PsiDetailElement.Find(view.ViewMap.ViewFoil as BFoil) != null;
+			EnablePsiThermTools(detailShown);
+		}
+		#endregion Category, tools and images
+
+		#region Menu and project start handlers
+		/// <summary>
+		/// Tools menu: creates a thermal bridge detail from the active view.
+		/// </summary>
+		private void OnInsertCategory(IView activeView, string key)
+		{
+			Dot5Foil(activeView);
+		}
+
+		/// <summary>
+		/// Settings menu: shows the plug-in's control for the detail of the active view.
+		/// </summary>
+		private void OnSettingsCategory(IView activeView, string key)
+		{
+			if (bq == null)
+			{
+				RegisterToolBox();
+			}
+			OnChangedView(activeView, EventArgs.Empty);
+			ShowPsiThermDialog();
+		}
+
+		/// <summary>
+		/// File menu: inserts a module file into the active detail; the module must be of the
+		/// detail's calculation type.
+		/// </summary>
+		private void OnOpenPSIModuleFile(IView activeView, string key)
+		{
+			if (activeView == null || activeView.ViewMap == null)
+			{
+				return;
+			}
+			PsiDetailElement detail = PsiDetailElement.Find(activeView.ViewMap.ViewFoil as BFoil);
+			if (detail == null)
+			{
+				return;
+			}
+			string fileName = AskModuleFile(detail.PsiProps.ModuleCalcType);
+			if (fileName != null)
+			{
+				InsertModule(activeView, fileName, detail.PsiProps.ModuleCalcType);
+			}
+		}
+
+		/// <summary>
+		/// File menu: inserts a BB2 (reference) module file into the active view.
+		/// </summary>
+		private void OnOpenBB2Model(IView activeView, string key)
+		{
+			string fileName = AskModuleFile(ePsiThermModuleCalcType.reference);
+			if (fileName != null)
+			{
+				InsertModule(activeView, fileName, ePsiThermModuleCalcType.reference);
+			}
+		}
+
+		/// <summary>
+		/// File and view menu: starts a new module detail (reference calculation) in the active
+		/// document, or in a new document when none is open.
+		/// </summary>
+		private void OnOpenPsiBBReportFactory(IView activeView, string key)
+		{
+			if (activeView == null || activeView.Document == null)
+			{
+				ProjectStartCategorie categorie = new ProjectStartCategorie(Strings.strModuleTypBB2, 20, true);
+				categorie.projectStartCategorieEventHandler += new ProjectStartCategorieEventHandler(this.OnNewProjectStartBB2Model);
+				Torvolio.CyCore.Application.DocManager.NewDocument(true, categorie);
+				return;
+			}
+			ViewMan2D viewMan = activeView.ViewMap.ViewMan as ViewMan2D;
+			OnNewProjectStartBB2Model(activeView.Document, activeView.ActiveFoil, viewMan != null ? viewMan.Scale : 20.0);
+		}
+
+		/// <summary>
+		/// The module file the user picks from the module folder of the calculation type; null
+		/// when the dialog is cancelled.
+		/// </summary>
+		private string AskModuleFile(ePsiThermModuleCalcType calcType)
+		{
+			using (OpenFileDialog dialog = new OpenFileDialog())
+			{
+				IORegister register = IOManager.IORegistry[m_oModuleBB2IORegister];
+				if (register != null && register.LoadableFileTypes.Count > 0)
+				{
+					string filter = "";
+					foreach (IFileTypeDescription fileType in register.LoadableFileTypes)
+					{
+						filter += (filter.Length > 0 ? "|" : "") + fileType.ComposeFileDialogFilterText();
+					}
+					dialog.Filter = filter;
+				}
+				dialog.InitialDirectory = PsiModuleSymbol.GetPath(calcType);
+				return dialog.ShowDialog() == DialogResult.OK ? dialog.FileName : null;
+			}
+		}
+
+		/// <summary>
+		/// Project start: the detail view of a new BB2 module (reference calculation).
+		/// </summary>
+		private IView OnNewProjectStartBB2Model(Document document, BFoil activeFoil, double scale)
+		{
+			ProjectStartCategorieEventArgs e = new ProjectStartCategorieEventArgs(document, activeFoil, scale);
+			pSAS_PsiModule_Start(e);
+			return e.returnedData as IView;
+		}
+
+		/// <summary>
+		/// Project start: the detail view of a new own module (calculated with its real geometry).
+		/// </summary>
+		private IView OnNewProjectStartOwnModel(Document document, BFoil activeFoil, double scale)
+		{
+			ProjectStartCategorieEventArgs e = new ProjectStartCategorieEventArgs(document, activeFoil, scale);
+			pSAS_PsiModule_Start_2(e);
+			return e.returnedData as IView;
+		}
+		#endregion Menu and project start handlers
+
+		#region Tool click handlers
+		private void OnInsertCommandClick(IView activeView, Guid toolId)
+		{
+			Dot5Foil(activeView);
+		}
+
+		/// <summary>
+		/// A new detail from an XML geometry file: no reader of such a file is part of this program, so the function
+		/// is reported as not available, as the plug-in does for its other missing functions.
+		/// </summary>
+		private void OnInsertCommandClickDetailFromXML(IView activeView, Guid toolId)
+		{
+			Torvolio.CyCore.Document.ShowFunctionNotAvailable();
+		}
+
+		private void OnInsertCommandClickDetailV3(IView activeView, Guid toolId)
+		{
+			Dot5Foil(activeView);
+		}
+
+		private void OnInsertCommandClickRect(IView activeView, Guid toolId)
+		{
+			OnToolEvenCreateTEwall(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickPoly(IView activeView, Guid toolId)
+		{
+			OnToolEvenCreateTEwall(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickCross(IView activeView, Guid toolId)
+		{
+			OnToolCrossSection(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickHS(IView activeView, Guid toolId)
+		{
+			OnToolHeatSource(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickBoundaryInside(IView activeView, Guid toolId)
+		{
+			OnToolBoundaryInsidePolyline(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickBoundaryOutside(IView activeView, Guid toolId)
+		{
+			OnToolBoundaryOutsidePolyline(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickBoundaryTypeInside(IView activeView, Guid toolId)
+		{
+			OnToolBoundaryInsideLine(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickBoundaryTypeOutside(IView activeView, Guid toolId)
+		{
+			OnToolBoundaryOutsideLine(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickBoundaryFreeInside(IView activeView, Guid toolId)
+		{
+			OnToolBoundaryFreeLine(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickBoundaryFreeOutside(IView activeView, Guid toolId)
+		{
+			OnToolBoundaryFreePolyline(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickUValueSection(IView activeView, Guid toolId)
+		{
+			OnToolEvenCreateU(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickTemperatur(IView activeView, Guid toolId)
+		{
+			OnToolTemperatureLabel(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickEval(IView activeView, Guid toolId)
+		{
+			OnToolEvaluationLine(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickExtraEvaluation(IView activeView, Guid toolId)
+		{
+			OnToolTrialEvaluationLine(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickPrintBox(IView activeView, Guid toolId)
+		{
+			OnToolPrintBox(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickTemperatureColorBar(IView activeView, Guid toolId)
+		{
+			OnToolColorBar(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickMaterialLegend(IView activeView, Guid toolId)
+		{
+			OnToolMaterialLegend(activeView, toolId);
+		}
+
+		private void OnInsertCommandClickBoundaryLegend(IView activeView, Guid toolId)
+		{
+			OnToolBoundaryLegend(activeView, toolId);
+		}
+
+		/// <summary>
+		/// Meshes and calculates the detail of the active view and shows the results.
+		/// </summary>
+		private void OnInsertCommandClickGrid(IView activeView, Guid toolId)
+		{
+			Calculate(activeView, true);
+		}
+
+		private void OnInsertCommandClickGridToolViewMesh(IView activeView, Guid toolId)
+		{
+			ToggleDrawing(activeView, p => p.DrawFEMElements = !p.DrawFEMElements);
+		}
+
+		private void OnInsertCommandClickGridToolViewColorNet(IView activeView, Guid toolId)
+		{
+			ToggleDrawing(activeView, p => p.DrawFillColor = !p.DrawFillColor);
+		}
+
+		private void OnInsertCommandClickGridToolViewLines(IView activeView, Guid toolId)
+		{
+			ToggleDrawing(activeView, p => p.DrawIsotherms = !p.DrawIsotherms);
+		}
+
+		private void OnInsertCommandClickGridToolViewIsoLines(IView activeView, Guid toolId)
+		{
+			ToggleDrawing(activeView, p => p.DrawIsoWithLettering = !p.DrawIsoWithLettering);
+		}
+
+		private void OnInsertCommandClickHeatFlowArrow(IView activeView, Guid toolId)
+		{
+			ToggleDrawing(activeView, p => p.DrawHeatFlowArrows = !p.DrawHeatFlowArrows);
+		}
+
+		/// <summary>
+		/// Switches a display setting of the active view's detail and draws the detail again.
+		/// </summary>
+		private static void ToggleDrawing(IView activeView, Action<PsiDetailProperties> toggle)
+		{
+			if (activeView == null || activeView.ViewMap == null)
+			{
+				return;
+			}
+			PsiDetailElement detail = PsiDetailElement.Find(activeView.ViewMap.ViewFoil as BFoil);
+			if (detail == null || detail.PsiProps == null)
+			{
+				return;
+			}
+			toggle(detail.PsiProps);
+			PsiDetailElement.UpdateDrawing(activeView, detail.PsiProps);
+		}
+
+		/// <summary>
+		/// After a detail's settings changed: binds the plug-in's control to the detail of the
+		/// active view again and draws that detail anew.
+		/// </summary>
+		internal static void UpdateViews()
+		{
+			IView view = Torvolio.CyCore.Application.ActiveView;
+			if (view == null || view.ViewMap == null)
+			{
+				return;
+			}
+			PsiDetailElement detail = PsiDetailElement.Find(view.ViewMap.ViewFoil as BFoil);
+			if (detail == null || detail.PsiProps == null)
+			{
+				return;
+			}
+			OnChangedView(view, EventArgs.Empty);
+			PsiDetailElement.UpdateDrawing(view, detail.PsiProps);
+		}
+		#endregion Tool click handlers
 	}
 }

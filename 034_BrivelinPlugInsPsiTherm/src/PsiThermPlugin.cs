@@ -28,7 +28,6 @@ using Torvolio.CyPlugIn;
 using Torvolio.CaltaRa.Materials;
 
 using Brivelin.PlugIns.PsiTherm.Elements;
-using Brivelin.PlugIns.PsiTherm.Elements.Steel2Database;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 using Brivelin.PlugIns.PsiTherm.Elements.Pages;
@@ -45,6 +44,154 @@ namespace Brivelin.PlugIns.PsiTherm
     /// </summary>
     public partial class PsiTherm : IPlugIn, ILicenseComponent, ILicenseComponentDialog, IPsiTherm
     {
+        #region Plug-in and licence state
+
+        /// <summary>
+        /// The licence identity of the plug-in: the entry the lock is asked about.
+        /// </summary>
+        internal static class Core
+        {
+            internal const string ApplicationID = c_pluginName;
+        }
+
+        /// <summary>The toolbox control of the plug-in; RegisterToolBox creates it.</summary>
+        internal static PsiThermMainCrtl bq = null;
+        /// <summary>Edition from the licence flag (0: none or demo, 3, 4, 5); LicenceControlSevLock sets it.</summary>
+        internal static int al = 0;
+        /// <summary>Sub-licence (module) level (-1: none, 4, 5, 6); LicenceControlSevLock sets it.</summary>
+        internal static int am = -1;
+        /// <summary>Seller of the licence as the lock reports it.</summary>
+        internal static string ao = "";
+        /// <summary>The activation data the host stored for the plug-in.</summary>
+        private string an;
+        /// <summary>True once CheckDongle has run for this instance.</summary>
+        private bool cb;
+        /// <summary>True once the plug-in tools were activated for a detail view; reset when a document opens.</summary>
+        private bool bt;
+        /// <summary>True: saving a detail also writes its .cbq companion export; false deletes a stale one.</summary>
+        private static bool ap;
+        /// <summary>Mode and module calculation type the next new detail view starts with.</summary>
+        private static PsiDetailState bz;
+        /// <summary>Description of the plug-in.</summary>
+        private readonly string u = ResourceHelper.GetString("PlugInDescription");
+        /// <summary>Author of the plug-in.</summary>
+        private readonly string r = ResourceHelper.GetString("PlugInAuthor");
+        /// <summary>The licence data the host stored for the plug-in, upper case ("" if none); Initialize reads it.</summary>
+        internal static string LicenseInfoCode = "";
+        /// <summary>True when the stored licence data marks a demo.</summary>
+        private bool bDemo;
+
+        /// <summary>
+        /// The lock entry the plug-in's licence is checked against.
+        /// </summary>
+        internal static string LicenseServer
+        {
+            get { return Core.ApplicationID; }
+        }
+
+        /// <summary>
+        /// Prepares what the licensing dialog shows for the plug-in (IsLicensed, TrialDaysLeft):
+        /// the activation data the host stored is read into the lock once.
+        /// </summary>
+        private void SetLicensingDialog()
+        {
+            CheckDongle();
+        }
+
+        /// <summary>
+        /// True when the licence grants the plug-in's use; otherwise false and, if showMessage is
+        /// set, the user is asked to activate the plug-in.
+        /// </summary>
+        internal bool ShowLicenseInformationToUser(bool showMessage)
+        {
+            if (IsLicensed)
+            {
+                return true;
+            }
+            if (showMessage)
+            {
+                DoIdiotSafeMessage();
+            }
+            return false;
+        }
+
+        /// <summary>
+        /// True when the view shows a thermal bridge detail and the licence grants its use.
+        /// </summary>
+        private bool IsAccess(IView view)
+        {
+            if (view == null || view.ViewMap == null || view.ViewMap.ViewMan == null)
+            {
+                return false;
+            }
+            if (view.ViewMap.ViewMan.ViewManKey != VIEMAN_PSIDETAIL_GUID)
+            {
+                return false;
+            }
+            return ShowLicenseInformationToUser(true);
+        }
+
+        /// <summary>
+        /// Binds the toolbox to the detail of the view that became active (sender: that view,
+        /// otherwise the active view).
+        /// </summary>
+        internal static void OnChangedView(object sender, EventArgs e)
+        {
+            IView view = sender as IView ?? Application.ActiveView;
+            if (bq == null || view == null || view.ViewMap == null)
+            {
+                return;
+            }
+            PsiDetailElement psiDetail = PsiDetailElement.Find(view.ViewMap.ViewFoil);
+            if (psiDetail != null)
+            {
+                bq.SetPsiDetailPropertiesReference(psiDetail.PsiProps, view);
+            }
+        }
+
+        /// <summary>
+        /// Rebuilds the drawing of a detail saved without result elements: the net, colour, iso
+        /// and heat flow elements are created (inserted into the view when insert is set) and
+        /// the detail is drawn again.
+        /// </summary>
+        private static void RecreateOldContentDrawing(IView view, ViewMapGeo viewMap, PsiDetailElement psiDetail, bool insert)
+        {
+            if (view == null || viewMap == null || psiDetail == null)
+            {
+                return;
+            }
+            CreateNetAndColorElements(view, viewMap, psiDetail, insert);
+            PsiDetailElement.UpdateDrawing(view, psiDetail.PsiProps);
+        }
+
+        /// <summary>
+        /// Makes the detail view of a new document (start category of CreatePsiThermView).
+        /// </summary>
+        private IView PsiTherm_projectStartCategorieEventHandler(Document document, BFoil activeFoil, double scale)
+        {
+            ProjectStartCategorieEventArgs e = new ProjectStartCategorieEventArgs(document, activeFoil, scale);
+            pSAS_PsiTherm_Start(e);
+            return e.returnedData as IView;
+        }
+
+        /// <summary>
+        /// Image indices of the material tools in the plug-in's image list.
+        /// </summary>
+        internal class FM
+        {
+            internal int image_MaterialPic_16x16;
+            internal int image_MaterialSet_16x16;
+        }
+
+        /// <summary>
+        /// The type of the shared s_ym slot of the plug-in; the plug-in reads no members of it.
+        /// </summary>
+        internal class YM
+        {
+        }
+
+        #endregion Plug-in and licence state
+
         private void CheckDongle()
         {
             if (!SevLockHelper.IsHott) { return; }
@@ -85,7 +232,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     // booleans are written with their default text, True or False, and the
                     // plug-in's product version is added last.
                     string sActivationString = SevLockHelper.KeyAppID + "=\"" + SevLockHelper.StrHot;
-                    sActivationString += "\" " + SevLockHelper.KeyProductFeature + "=\"" + featureId;
+                    sActivationString += "\" " + SevLockHelper.KeyTrue + "=\"" + featureId;
                     sActivationString += "\" " + sStudentActivationKey + "=\"" + hasStudentKey;
                     sActivationString += "\" " + sDemoActivationKey + "=\"" + hasDemoKey;
                     sActivationString += "\" " + SevLockHelper.KeyVersion + "=\"" + System.Windows.Forms.Application.ProductVersion + "\"";
@@ -166,7 +313,7 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 // Any failure, including a missing bq, is returned as null, so callers must check
                 // for null.
-                return bq.GetPsiDetailClass();
+                return bq.atx();
             }
             catch
             {
@@ -174,11 +321,11 @@ namespace Brivelin.PlugIns.PsiTherm
             }
         }
 
-        internal static void ChangeDrawingPropertiesSave(object sender, EventArgs e)
+        internal static void ChangeDrawingPropertiesSave(PsiEventArgs args)
         {
             // here you gets notice if dataValue in detail is changed
             if (bq == null) { return; }
-            PsiDetailElement psiTherm = bq.GetPsiDetailClass();
+            PsiDetailElement psiTherm = bq.atx();
             if (psiTherm == null) { return; }
             if (psiTherm.PsiProps == null) { return; }
 
@@ -191,7 +338,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     PsiDetailPage dlgPage = new PsiDetailPage();
                     dlgPage.SetDataReference(psiProps);
                     CyDialogDefaultsEventArgs cyDlgDefArgs = new CyDialogDefaultsEventArgs(dlgPage);
-                    string sCategName = dlgPage.Data.GetCategoryName(CyConfigCategoryType.User);
+                    string sCategName = dlgPage.Data.GetCategoryName(CyConfigCategoryType.DefaultDialogData);
                     // The second indexer argument is passed as true; the category is looked up by
                     // the name from the page data.
                     cyDlgDefArgs.ConfigCategory = Torvolio.PrilaZo.GlobalConfig.Categories[sCategName, true];
@@ -199,7 +346,7 @@ namespace Brivelin.PlugIns.PsiTherm
                     // the values are copied into the application-wide properties, so new details
                     // start with the same values.
                     bool b = psiDefaultsProvider.WriteDefaults(cyDlgDefArgs);
-                    PsiDetailProperties appProps = Application.BaseProps.FindBaseProperties(typeof(PsiDetailElement), BasePropertiesDomain.Application, typeof(PsiDetailProperties)) as PsiDetailProperties;
+                    PsiDetailProperties appProps = Application.BaseProps.FindBaseProperties(typeof(PsiDetailElement), 0, typeof(PsiDetailProperties)) as PsiDetailProperties;
                     if (appProps != null)
                     {
                         appProps.CopyValuesFrom(psiProps);
@@ -219,7 +366,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             try
             {
-                PsiDetailElement psiTherm = bq.GetPsiDetailClass();
+                PsiDetailElement psiTherm = bq.atx();
                 // Each edition mode handles saving differently; other modes do nothing before the
                 // save.
                 switch (psiTherm.PsiProps.Modus)
@@ -231,7 +378,7 @@ namespace Brivelin.PlugIns.PsiTherm
                         break;
                     case ePsiThermModus.psiTherm_Module:
                         {
-                            PsiModuleElement psiPM = psiTherm.GetConnectedPsiModuleElem();
+                            PsiModuleElement psiPM = psiTherm.GetChildPsiModuleElement();
                             if (psiPM != null)
                             {
                                 SaveAsPositionNumberAndDescription(sender, psiTherm);
@@ -239,7 +386,7 @@ namespace Brivelin.PlugIns.PsiTherm
                                 PsiModuleProperties psiPMProps = psiPM.PsiModuleProperties;
                                 if (psiPMProps == null)
                                 {
-                                    psiPMProps = new PsiModuleProperties(typeof(PsiModuleElement), BasePropertiesDomain.Application);
+                                    psiPMProps = new PsiModuleProperties(typeof(PsiModuleElement), 0);
                                     int nReturned = psiPM.Properties.Add(psiPMProps);
                                 }
                                 // Name and description are only filled from the position data when
@@ -310,7 +457,7 @@ namespace Brivelin.PlugIns.PsiTherm
                                 {
                                     psiTherm.PsiProps.GenePosNum = sPosList[0];
                                     psiTherm.PsiProps.GenePosName1 = newDescription;
-                                    UpdateDialogDataResult udr = bq.UpdatePsiPageOnChanges(false);
+                                    UpdateDialogDataResult udr = bq.atu(false);
                                 }
                             }
                         }
@@ -336,7 +483,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 }
                 // An exception in this method is only logged, so a failed export never aborts the
                 // save that has already happened.
-                PsiDetailElement psiTherm = bq.GetPsiDetailClass();
+                PsiDetailElement psiTherm = bq.atx();
                 ePsiThermModus modus = psiTherm.PsiProps.Modus;
                 switch (modus)
                 {
@@ -459,7 +606,7 @@ namespace Brivelin.PlugIns.PsiTherm
                                             // file, even though the folder is still created.
                                             if (destfilename.IndexOf("psisymbole") > 0)
                                             {
-                                                vm.SaveSelectedObjectsAsSymbol(destfilename);
+                                                vm.SaveSelectedObjectsAsSymbol(destfilename, null);
                                             }
                                         }
                                     }
@@ -564,6 +711,15 @@ namespace Brivelin.PlugIns.PsiTherm
 
         private void OnDocumentOpened(DocumentEventArgs sender)
         {
+            HeatBridgesCheck();
+
+            if (sender.Document != null)
+            {
+                // Detach first, then attach, so the handler is registered only once per document
+                // even when the opened event fires again for a document already seen.
+                sender.Document.DocumentBaseObjectModified -= OnDocBaseObjectModified;
+                sender.Document.DocumentBaseObjectModified += OnDocBaseObjectModified;
+            }
             try
             {
                 IIBaseObjectEnumerator bge = sender.Document.DocumentGroup.BaseObjectList.GetEnumerator();
@@ -602,7 +758,7 @@ namespace Brivelin.PlugIns.PsiTherm
                             // make startupdate if necessary...
                             if (psiDetail.getSuperelementlist().Count > 0)
                             {
-                                psiDetail.MakeUpdate(null);
+                                psiDetail.InitFromData(null);
                                 PsiDetailElement.UpdateDrawing(null, psiDetail.PsiProps);
                             }
                         }
@@ -629,7 +785,8 @@ namespace Brivelin.PlugIns.PsiTherm
             // properties handlers all use it, so this has to run before them.
             bq = new PsiThermMainCrtl();
             bq.OnChangeDrawingProperties += ChangeDrawingPropertiesSave;
-            bq.OnChangeCalculateProperties += ChangeCalculateProperties;
+            bq.OnChangeDrawingProperties += Instance_OnEventHandlerGenericPositionPropertiesChanged;
+            bq.OnChangeCalculateProperties += Instance_OnEventHandlerRecalcPsi_And_OR_ClearMeshFlag;
 
             // create the external Toolbox window...
             ToolboxItemData itemData = new ToolboxItemData(bq, title, symbol);
@@ -679,9 +836,9 @@ namespace Brivelin.PlugIns.PsiTherm
         private void EnablePsiThermTools(bool enabled)
         {
             // The loop starts at 1, so the tool at index 0 is never enabled or disabled here.
-            for (int toolId = 1; toolId < ac.CategoryTools.Count; toolId++)
+            for (int toolId = 1; toolId < _gArchitectCategoryTools.CategoryTools.Count; toolId++)
             {
-                ToolsData td = ac.CategoryTools[toolId];
+                ToolsData td = _gArchitectCategoryTools.CategoryTools[toolId];
                 if (td != null)
                 {
                     Application.MDIParent.CategoryEnableTool(td.ToolID, enabled);
@@ -703,7 +860,7 @@ namespace Brivelin.PlugIns.PsiTherm
             {
                 psiProps.GenePosNum = posNumDescDialogl.PositionNumber;
                 psiProps.GenePosName1 = posNumDescDialogl.Description;
-                UpdateDialogDataResult udr = bq.UpdatePsiPageOnChanges(false);
+                UpdateDialogDataResult udr = bq.atu(false);
             }
         }
 
@@ -716,12 +873,12 @@ namespace Brivelin.PlugIns.PsiTherm
         #region IPlugIn/IPsiTherm Member
         internal static ulong CategOffset
         {
-            get { return bs; }
+            get { return s_baseValue; }
         }
 
         internal static Boundary4108Table boundary4108
         {
-            get { return br; }
+            get { return s_boundary4108Table; }
         }
         /// <summary>
         /// <para><b>Description</b> of the plug-in.</para>
@@ -754,7 +911,7 @@ namespace Brivelin.PlugIns.PsiTherm
             get
             {
                 string productname;
-                productname = aa;
+                productname = m_s_name;
                 if (Application.Version.Student)
                 {
                     // In student mode the seller value decides between the student name and the
@@ -865,7 +1022,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                return ab;
+                return m_s_versionLang;
             }
         }
         /// <summary>
@@ -876,7 +1033,7 @@ namespace Brivelin.PlugIns.PsiTherm
         {
             get
             {
-                return v;
+                return m_s_version;
             }
         }
 
@@ -931,7 +1088,7 @@ namespace Brivelin.PlugIns.PsiTherm
             // reset sevlock...
             al = 0;
             am = -1;
-            bool bRet = SevLockHelper.IsLicensed(Core.ApplicationID, FA, Application.Version.LicenceNumber);
+            bool bRet = SevLockHelper.IsLicensed(Core.ApplicationID, s_code, Application.Version.LicenceNumber);
             long flagBasic = SevLockHelper.UserOtherInfoL;
             ao = SevLockHelper.LicenseSeller;
 

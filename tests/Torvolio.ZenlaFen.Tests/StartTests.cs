@@ -112,7 +112,10 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.True(controls.OfType<Catalog>().Single().Visible);
                 DocumentViewer documents = controls.OfType<DocumentViewer>().Single();
 
+                // With the plug-ins' kinds of project registered, File/New asks for one: OK takes the first.
+                user.Start();
                 window.InvokeToolClickEvent("New");
+                user.Stop();
                 System.Windows.Forms.Application.DoEvents();
 
                 // File/New brings the document viewer's panel to the front.

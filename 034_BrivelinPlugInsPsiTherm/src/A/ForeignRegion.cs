@@ -10,7 +10,6 @@ using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
-using Brivelin.PlugIns.PsiTherm.Elements.VolumeElements;
 
 namespace A {
     /// <summary>
@@ -1213,7 +1212,7 @@ namespace A {
 
                 elements.Add(element);
                 partialElements.Add(element);
-                gridCell.L(element);
+                gridCell.hv.Add(element);
             } else {
                 AddTriangles(elements, node1, node2, node3, node4, partialElements, row, column, gridCell, contour);
             }
@@ -1232,7 +1231,7 @@ namespace A {
                 element.L(column, row);
                 elements.Add(element);
                 partialElements.Add(element);
-                gridCell.L(element);
+                gridCell.hv.Add(element);
             }
         }
 
@@ -1325,7 +1324,7 @@ namespace A {
                     }
 
                     // Cells that fail this check are skipped and get no links across cell sides.
-                    if (!cell.L) {
+                    if (cell.L == null) {
                         continue;
                     }
 
@@ -1335,7 +1334,7 @@ namespace A {
                         if (row > 0 && cell.L[bottom].hf == null) {
                             OM belowCell = grid[column, row - 1].ix as OM;
                             if (belowCell != null) {
-                                if (belowCell.L) {
+                                if (belowCell.L != null) {
                                     cell.L[bottom].hf = belowCell.L[top];
                                     belowCell.L[top].hf = cell.L[bottom];
                                 }
@@ -1349,7 +1348,7 @@ namespace A {
                         // the right side.
                         if (column < columns && cell.L[bottom].hf == null) {
                             OM rightCell = grid[column + 1, row].ix as OM;
-                            if (rightCell != null && rightCell.L) {
+                            if (rightCell != null && rightCell.L != null) {
                                 cell.L[right].hf = rightCell.L[left];
                                 rightCell.L[left].hf = cell.L[right];
                             }
@@ -1361,7 +1360,7 @@ namespace A {
                         if (row < rows && cell.L[top].hf == null) {
                             OM aboveCell = grid[column, row + 1].ix as OM;
                             if (aboveCell != null) {
-                                if (aboveCell.L) {
+                                if (aboveCell.L != null) {
                                     cell.L[top].hf = aboveCell.L[bottom];
                                     aboveCell.L[bottom].hf = cell.L[top];
                                 }
@@ -1374,7 +1373,7 @@ namespace A {
                         if (column > 0 && cell.L[left].hf == null) {
                             OM leftCell = grid[column - 1, row].ix as OM;
                             if (leftCell != null) {
-                                if (leftCell.L) {
+                                if (leftCell.L != null) {
                                     cell.L[left].hf = leftCell.L[right];
                                     leftCell.L[right].hf = cell.L[left];
                                 }
@@ -1437,7 +1436,7 @@ namespace A {
             if (ownCell != null) {
                 // In a cell split into several parts the parts also border each other, so the
                 // search repeats with the other parts of the own cell.
-                if (ownCell.L > 1) {
+                if (ownCell.hv.Count > 1) {
                     neighbours.Clear();
                     if (excluded != null) {
                         foreach (KM excludedElement in excluded) {

@@ -4,12 +4,14 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm;
+using Brivelin.PlugIns.PsiTherm.Calculation;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Mesh;
 using Brivelin.PlugIns.PsiTherm.Resources;
 using DraraLio;
+using DraraLio.Fem2DHeat;
 using DraraLio.FemMath;
 using DraraLio.FVM;
 using System;
@@ -43,11 +45,11 @@ namespace A
 		internal static double iv = 1.0;
 		private bool detailMode;
 		private LR.TM meshEventHandler;
-		public List<FR> ii = new List<FR>();
+		public List<ForeignRegion> ii = new List<ForeignRegion>();
 		public List<KM> ij = new List<KM>();
 		public List<AR> ik = new List<AR>();
-		public List<GM> il = new List<GM>();
-		public List<GM> im = new List<GM>();
+		public List<BoundaryColum> il = new List<BoundaryColum>();
+		public List<BoundaryColum> im = new List<BoundaryColum>();
 		protected IView hz;
 		protected PsiDetailElement ia;
 
@@ -139,7 +141,7 @@ namespace A
 			{
 				return;
 			}
-			bool updated = this.ia.ZL(this, this.hz);
+			bool updated = this.ia.InitWithSingleTemperature(this as FemMesh2D, this.hz);
 		}
 
 		internal void H()
@@ -148,14 +150,14 @@ namespace A
 			{
 				return;
 			}
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				ISuperElement superElement = region.jh as ISuperElement;
+				ISuperElement superElement = region.Owner as ISuperElement;
 				if (superElement != null)
 				{
 					SuperElementBaseProperties superProps = superElement.SuperProps;
 					superProps.FixElements.Clear();
-					foreach (KM element in region.jk)
+					foreach (KM element in region.Elements)
 					{
 						superProps.FixElements.Add(new FemEleCoords(element.L()));
 					}
@@ -163,7 +165,7 @@ namespace A
 			}
 		}
 
-		private void PairOpenEdges(List<WM> openEdges)
+		protected void PairOpenEdges(List<WM> openEdges)
 		{
 			openEdges.Clear();
 			foreach (KM element in this.ij)
@@ -204,33 +206,33 @@ namespace A
 			}
 		}
 
-		private void PrepareRegions()
+		protected void PrepareRegions()
 		{
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				region.P();
+				region.AssignNeighbourhoods();
 			}
 		}
 
 		protected void K()
 		{
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				region.jk = new List<KM>();
+				region.Elements = new List<KM>();
 			}
 			foreach (KM element in this.ij)
 			{
-				((FR)element.hj).jk.Add(element);
+				((ForeignRegion)element.hj).Elements.Add(element);
 			}
 		}
 
-		private static FR FindAdjacentRegion(List<FR> regions, FR exclude, Vector2 start, Vector2 end)
+		private static ForeignRegion FindAdjacentRegion(List<ForeignRegion> regions, ForeignRegion exclude, Vector2 start, Vector2 end)
 		{
-			foreach (FR region in regions)
+			foreach (ForeignRegion region in regions)
 			{
 				if (!exclude.Equals(region))
 				{
-					foreach (var polygon in region.jf)
+					foreach (var polygon in region.Contours)
 					{
 						foreach (Poly2 contour in polygon.Contours)
 						{
@@ -260,17 +262,17 @@ namespace A
 			return null;
 		}
 
-		private static List<FR> FindAdjacentRegions(List<FR> regions, FR exclude, Vector2 start, Vector2 end)
+		private static List<ForeignRegion> FindAdjacentRegions(List<ForeignRegion> regions, ForeignRegion exclude, Vector2 start, Vector2 end)
 		{
-			List<FR> found = new List<FR>();
-			foreach (FR region in regions)
+			List<ForeignRegion> found = new List<ForeignRegion>();
+			foreach (ForeignRegion region in regions)
 			{
 				if (!exclude.Equals(region))
 				{
-					FR match = null;
-					if (region.L)
+					ForeignRegion match = null;
+					if (region.IsFixElement)
 					{
-						foreach (Poly2 contour in region.jg.Contours)
+						foreach (Poly2 contour in region.OuterContour.Contours)
 						{
 							for (int i = 0; i < contour.Points.Count; i++)
 							{
@@ -322,9 +324,9 @@ namespace A
 		protected void T()
 		{
 			List<KM> touched = new List<KM>();
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				foreach (WM edge in region.ji)
+				foreach (WM edge in region.Edges)
 				{
 					if (!touched.Contains(edge.he))
 					{
@@ -335,14 +337,14 @@ namespace A
 						// Only edges longer than 1E-08 are normalised, so the division never sees
 						// a zero length.
 						Vector2 direction = edge.L() / edge.hg;
-						foreach (FR other in this.ii)
+						foreach (ForeignRegion other in this.ii)
 						{
 							if (!region.Equals(other))
 							{
-								// The snap distance is limited by the smaller jo of the two
+								// The snap distance is limited by the smaller MinElementSize of the two
 								// regions.
-								double maxDistance = Math.Min(region.jo, other.jo);
-								foreach (WM otherEdge in other.ji)
+								double maxDistance = Math.Min(region.MinElementSize, other.MinElementSize);
+								foreach (WM otherEdge in other.Edges)
 								{
 									if (otherEdge.hg >= 1E-08)
 									{
@@ -356,24 +358,24 @@ namespace A
 											if (Math.Abs(direction.DotProduct(otherDirection) + 1.0) < 1E-06)
 											{
 												// The shorter edge's endpoint is the one that moves.
-												// V() on a region guards the node that must stay
+												// IsBoundaryPoint() on a region guards the node that must stay
 												// fixed, and when the first choice is guarded the
 												// merge goes the other way.
 												if (otherEdge.hg < edge.hg + 1E-08)
 												{
 													Vector2 otherEnd = otherEdge.hd.L();
 													Vector2 start = edge.hc.L();
-													if (region.atk(otherEnd))
+													if (region.IsOnOuterContour(otherEnd))
 													{
-														if (other.atk(start))
+														if (other.IsOnOuterContour(start))
 														{
-															if (!other.V(otherEnd))
+															if (!other.IsBoundaryPoint(otherEnd))
 															{
 																LR.MergeNodes(edge, edge.hc, otherEdge, otherEdge.hd);
 															}
 															else
 															{
-																if (!region.V(start))
+																if (!region.IsBoundaryPoint(start))
 																{
 																	LR.MergeNodes(otherEdge, otherEdge.hd, edge, edge.hc);
 																}
@@ -385,15 +387,15 @@ namespace A
 												{
 													Vector2 start = edge.hc.L();
 													Vector2 otherEnd = otherEdge.hd.L();
-													if (other.atk(start) && region.atk(otherEnd))
+													if (other.IsOnOuterContour(start) && region.IsOnOuterContour(otherEnd))
 													{
-														if (!region.V(start))
+														if (!region.IsBoundaryPoint(start))
 														{
 															LR.MergeNodes(otherEdge, otherEdge.hd, edge, edge.hc);
 														}
 														else
 														{
-															if (!other.V(otherEnd))
+															if (!other.IsBoundaryPoint(otherEnd))
 															{
 																LR.MergeNodes(edge, edge.hc, otherEdge, otherEdge.hd);
 															}
@@ -445,9 +447,9 @@ namespace A
 		protected void BL()
 		{
 			List<KM> touched = new List<KM>();
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				foreach (WM edge in region.ji)
+				foreach (WM edge in region.Edges)
 				{
 					if (!touched.Contains(edge.he))
 					{
@@ -456,16 +458,16 @@ namespace A
 					if (edge.hg >= 1E-08)
 					{
 						Vector2 direction = edge.L() / edge.hg;
-						foreach (FR other in this.ii)
+						foreach (ForeignRegion other in this.ii)
 						{
 							if (!region.Equals(other))
 							{
-								// This pass only pairs regions where neither has L set. LL and AL
-								// cover pairs in which the other region has L set.
-								if (!region.L && !other.L)
+								// This pass only pairs regions where neither is a fix element. LL and AL
+								// cover pairs in which the other region is a fix element.
+								if (!region.IsFixElement && !other.IsFixElement)
 								{
-									double maxDistance = Math.Min(region.jo, other.jo);
-									foreach (WM otherEdge in other.ji)
+									double maxDistance = Math.Min(region.MinElementSize, other.MinElementSize);
+									foreach (WM otherEdge in other.Edges)
 									{
 										if (otherEdge.hg >= 1E-08)
 										{
@@ -478,11 +480,11 @@ namespace A
 													if (otherEdge.hg < edge.hg + 1E-08)
 													{
 														Vector2 otherEnd = otherEdge.hd.L();
-														if (region.atk(otherEnd))
+														if (region.IsOnOuterContour(otherEnd))
 														{
-															if (other.atk(edge.hc.L()))
+															if (other.IsOnOuterContour(edge.hc.L()))
 															{
-																if (!other.U(otherEnd))
+																if (!other.IsContourPoint(otherEnd))
 																{
 																	edge.hc.F(otherEdge.hd);
 																	otherEdge.asp();
@@ -506,11 +508,11 @@ namespace A
 													else
 													{
 														Vector2 start = edge.hc.L();
-														if (other.atk(start))
+														if (other.IsOnOuterContour(start))
 														{
-															if (region.atk(otherEdge.hd.L()))
+															if (region.IsOnOuterContour(otherEdge.hd.L()))
 															{
-																if (!region.U(start))
+																if (!region.IsContourPoint(start))
 																{
 																	otherEdge.hd.F(edge.hc);
 																	edge.asp();
@@ -575,9 +577,9 @@ namespace A
 		protected void LL()
 		{
 			List<KM> touched = new List<KM>();
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				foreach (WM edge in region.ji)
+				foreach (WM edge in region.Edges)
 				{
 					if (!touched.Contains(edge.he))
 					{
@@ -586,14 +588,14 @@ namespace A
 					if (edge.hg >= 1E-08)
 					{
 						Vector2 direction = edge.L() / edge.hg;
-						foreach (FR other in this.ii)
+						foreach (ForeignRegion other in this.ii)
 						{
 							if (!region.Equals(other))
 							{
-								if ((!region.L && other.L) || (region.L && other.L))
+								if ((!region.IsFixElement && other.IsFixElement) || (region.IsFixElement && other.IsFixElement))
 								{
-									double maxDistance = Math.Min(region.jo, other.jo);
-									foreach (WM otherEdge in other.ji)
+									double maxDistance = Math.Min(region.MinElementSize, other.MinElementSize);
+									foreach (WM otherEdge in other.Edges)
 									{
 										if (otherEdge.hg >= 1E-08)
 										{
@@ -606,11 +608,11 @@ namespace A
 													if (otherEdge.hg < edge.hg + 1E-08)
 													{
 														Vector2 otherEnd = otherEdge.hd.L();
-														if (region.atk(otherEnd))
+														if (region.IsOnOuterContour(otherEnd))
 														{
-															if (other.atk(edge.hc.L()))
+															if (other.IsOnOuterContour(edge.hc.L()))
 															{
-																if (!other.P(otherEnd))
+																if (!other.IsOuterContourPoint(otherEnd))
 																{
 																	edge.hc.F(otherEdge.hd);
 																	otherEdge.asp();
@@ -634,11 +636,11 @@ namespace A
 													else
 													{
 														Vector2 start = edge.hc.L();
-														if (other.atk(start))
+														if (other.IsOnOuterContour(start))
 														{
-															if (region.atk(otherEdge.hd.L()))
+															if (region.IsOnOuterContour(otherEdge.hd.L()))
 															{
-																if (!region.P(start))
+																if (!region.IsOuterContourPoint(start))
 																{
 																	otherEdge.hd.F(edge.hc);
 																	edge.asp();
@@ -703,9 +705,9 @@ namespace A
 		protected void AL()
 		{
 			List<KM> touched = new List<KM>();
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				foreach (WM edge in region.ji)
+				foreach (WM edge in region.Edges)
 				{
 					if (!touched.Contains(edge.he))
 					{
@@ -714,13 +716,13 @@ namespace A
 					if (edge.hg >= 1E-08)
 					{
 						Vector2 direction = edge.L() / edge.hg;
-						foreach (FR other in this.ii)
+						foreach (ForeignRegion other in this.ii)
 						{
 							if (!region.Equals(other))
 							{
-								if ((!region.L && other.L) || (region.L && other.L))
+								if ((!region.IsFixElement && other.IsFixElement) || (region.IsFixElement && other.IsFixElement))
 								{
-									foreach (WM otherEdge in other.ji)
+									foreach (WM otherEdge in other.Edges)
 									{
 										if (otherEdge.hg >= 1E-08)
 										{
@@ -735,7 +737,7 @@ namespace A
 												{
 													Vector2 start = edge.hc.L();
 													Vector2 otherEnd = otherEdge.hd.L();
-													if (region.atk(start) && other.atk(otherEnd) && !region.P(start))
+													if (region.IsOnOuterContour(start) && other.IsOnOuterContour(otherEnd) && !region.IsOuterContourPoint(start))
 													{
 														edge.hc.atd(otherEdge.hd);
 														edge.asp();
@@ -746,7 +748,7 @@ namespace A
 														// Other edges of the region whose end sat at the old
 														// start point (within 1E-05) are moved to the same
 														// target node so the region's outline stays closed.
-														foreach (WM neighbour in region.ji)
+														foreach (WM neighbour in region.Edges)
 														{
 															if (edge != neighbour)
 															{
@@ -772,7 +774,7 @@ namespace A
 												{
 													Vector2 end = edge.hd.L();
 													Vector2 otherStart = otherEdge.hc.L();
-													if (region.atk(end) && other.atk(otherStart) && !region.P(end))
+													if (region.IsOnOuterContour(end) && other.IsOnOuterContour(otherStart) && !region.IsOuterContourPoint(end))
 													{
 														edge.hd.atd(otherEdge.hc);
 														edge.asp();
@@ -780,7 +782,7 @@ namespace A
 														{
 															linked.asp();
 														}
-														foreach (WM neighbour in region.ji)
+														foreach (WM neighbour in region.Edges)
 														{
 															if (edge != neighbour)
 															{
@@ -837,7 +839,7 @@ namespace A
 			}
 		}
 
-		private void JoinBorders(out List<WM> openEdges, out List<XR> connectors)
+		protected void JoinBorders(out List<WM> openEdges, out List<XR> connectors)
 		{
 			if (this.detailMode)
 			{
@@ -874,7 +876,7 @@ namespace A
 			return openEdges;
 		}
 
-		private void SetupBorderElements(List<XR> connectors, out bool failed)
+		protected void SetupBorderElements(List<XR> connectors, out bool failed)
 		{
 			if (this.detailMode)
 			{
@@ -1025,11 +1027,11 @@ namespace A
 			}
 			foreach (KM element in removable)
 			{
-				// Dropped cells also leave their region's jk list, so element export does not meet
+				// Dropped cells also leave their region's Elements list, so element export does not meet
 				// them.
-				if (element.hj != null && element.hj is FR)
+				if (element.hj != null && element.hj is ForeignRegion)
 				{
-					bool removed = ((FR)element.hj).jk.Remove(element);
+					bool removed = ((ForeignRegion)element.hj).Elements.Remove(element);
 				}
 				this.ij.Remove(element);
 				result = true;
@@ -1045,6 +1047,94 @@ namespace A
 		public int V(bool refine, double ratio, int maxCount)
 		{
 			return LR.V(this.ij, refine, ratio, maxCount);
+		}
+
+		/// <summary>
+		/// Refines the elements that fail the ratio test (and were split fewer than maxCount times):
+		/// each is halved at the middle of its longest edge together with the element across that
+		/// edge. Without refine the failing elements are only counted. Returns their number.
+		/// </summary>
+		public static int V(List<KM> elements, bool refine, double ratio, int maxCount)
+		{
+			List<WM> longest = LR.CollectLongestEdges(elements, ratio, maxCount);
+			if (!refine)
+			{
+				return longest.Count;
+			}
+			foreach (WM edge in longest)
+			{
+				if (!elements.Contains(edge.he))
+				{
+					continue;
+				}
+				AR middle = new AR((edge.hc.F + edge.hd.F) / 2.0, (edge.hc.U + edge.hd.U) / 2.0);
+				List<WM> split = new List<WM>();
+				split.Add(new WM(middle, middle, 0.0));
+				WM twin = edge.hf;
+				List<KM> parts = LR.ReplaceElement(elements, edge.he, edge.he.L(edge, split));
+				if (twin != null && elements.Contains(twin.he))
+				{
+					List<KM> twinParts = LR.ReplaceElement(elements, twin.he, twin.he.L(twin, split));
+					foreach (KM part in parts)
+					{
+						foreach (WM partEdge in part.hm)
+						{
+							foreach (KM twinPart in twinParts)
+							{
+								foreach (WM twinEdge in twinPart.hm)
+								{
+									if (partEdge.L(twinEdge))
+									{
+										partEdge.hf = twinEdge;
+										twinEdge.hf = partEdge;
+									}
+								}
+							}
+						}
+					}
+				}
+			}
+			return longest.Count;
+		}
+
+		private static List<KM> ReplaceElement(List<KM> elements, KM element, List<KM> parts)
+		{
+			int index = elements.IndexOf(element);
+			elements[index] = parts[0];
+			for (int i = 1; i < parts.Count; i++)
+			{
+				elements.Add(parts[i]);
+			}
+			ForeignRegion region = element.hj as ForeignRegion;
+			if (region != null && region.Elements.Remove(element))
+			{
+				region.Elements.AddRange(parts);
+			}
+			return parts;
+		}
+
+		/// <summary>
+		/// Returns the connectors of the open edges that another element's open edge meets only
+		/// partly, so their elements can be split at its nodes.
+		/// </summary>
+		protected List<XR> asx(List<WM> openEdges)
+		{
+			List<XR> connectors = new List<XR>();
+			foreach (WM edge in openEdges)
+			{
+				foreach (WM other in openEdges)
+				{
+					if (other.he == edge.he)
+					{
+						continue;
+					}
+					if (Vector2.OverlapingTwoLines(edge.hc.L(), edge.hd.L(), other.hc.L(), other.hd.L(), LR.iq, LR.ir))
+					{
+						LR.AddPartialConnector(connectors, new XR(edge, other));
+					}
+				}
+			}
+			return connectors;
 		}
 
 		private static List<WM> CollectLongestEdges(List<KM> elements, double ratio, int maxCount)
@@ -1321,14 +1411,14 @@ namespace A
 					// are processed.
 					this.V(true, 6.0, 99999);
 				}
-				foreach (FR region in this.ii)
+				foreach (ForeignRegion region in this.ii)
 				{
-					region.V();
+					region.PrepareNodes();
 				}
 				double total = 0.0;
-				foreach (FR region in this.ii)
+				foreach (ForeignRegion region in this.ii)
 				{
-					total += region.F(8, 0.001);
+					total += region.Smooth(8, 0.001);
 				}
 				this.V("StopWatch End", null);
 				result = true;
@@ -1369,12 +1459,12 @@ namespace A
 			{
 				return this.V(node);
 			}
-			FR region = element.hj as FR;
+			ForeignRegion region = element.hj as ForeignRegion;
 			if (region == null)
 			{
 				return this.V(node);
 			}
-			foreach (AR existing in region.jj)
+			foreach (AR existing in region.Nodes)
 			{
 				if (existing.atc(node))
 				{
@@ -1394,7 +1484,7 @@ namespace A
 				node.L.Clear();
 			}
 			this.ik.Add(node);
-			region.jj.Add(node);
+			region.Nodes.Add(node);
 			return node;
 		}
 
@@ -1416,18 +1506,18 @@ namespace A
 			return node;
 		}
 
-		public virtual IFvmHeat2D U(RM mode)
+		public virtual IFvmHeat2D U(eMeshCalcType mode)
 		{
 			return null;
 		}
 
-		public virtual HeatConduction2D P(RM mode, BackgroundWorker worker = null, DoWorkEventArgs workArgs = null)
+		public virtual HeatConduction2D P(eMeshCalcType mode, BackgroundWorker worker = null, DoWorkEventArgs workArgs = null)
 		{
 			List<WM> openEdges = null;
 			return this.P(mode, true, out openEdges, worker, workArgs);
 		}
 
-		public virtual HeatConduction2D P(RM mode, bool setBoundaries, out List<WM> openEdges, BackgroundWorker worker = null, DoWorkEventArgs workArgs = null)
+		public virtual HeatConduction2D P(eMeshCalcType mode, bool setBoundaries, out List<WM> openEdges, BackgroundWorker worker = null, DoWorkEventArgs workArgs = null)
 		{
 			openEdges = new List<WM>();
 			this.V("StopWatch Start", null);
@@ -1469,29 +1559,29 @@ namespace A
 			// restarts at 1 and walks ii in the same order, so the two loops must keep the same
 			// iteration order.
 			int material = 1;
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
 				HeatConduction2D.eMaterialInfoFlags flags = 0;
-				if (region.je.IsModule)
+				if (region.SuperElement.IsModule)
 				{
 					flags |= HeatConduction2D.eMaterialInfoFlags.Modul;
 				}
-				if (!region.je.IsOrthotropic)
+				if (!region.SuperElement.IsOrthotropic)
 				{
-					heat.ExternStep003_SetMaterial(material++, region.je.LambdaMaterial, (long)flags);
+					heat.ExternStep003_SetMaterial(material++, region.SuperElement.LambdaMaterial, (long)flags);
 				}
 				else
 				{
-					heat.ExternStep003_SetMaterial(material++, region.je.Lambda, region.je.LambdaY, (long)flags);
+					heat.ExternStep003_SetMaterial(material++, region.SuperElement.Lambda, region.SuperElement.LambdaY, (long)flags);
 				}
 			}
 			int elementIndex = 1;
 			material = 1;
-			foreach (FR region in this.ii)
+			foreach (ForeignRegion region in this.ii)
 			{
-				if (region.je.IsModule)
+				if (region.SuperElement.IsModule)
 				{
-					foreach (KM element in region.jk)
+					foreach (KM element in region.Elements)
 					{
 						// Cells of module regions are always passed as inactive. Other cells are
 						// active unless hl is set.
@@ -1500,7 +1590,7 @@ namespace A
 				}
 				else
 				{
-					foreach (KM element in region.jk)
+					foreach (KM element in region.Elements)
 					{
 						LR.AddElement(heat, material, ref elementIndex, element, mode, !element.hl);
 					}
@@ -1509,9 +1599,9 @@ namespace A
 			}
 			if (setBoundaries)
 			{
-				List<GM> boundaries = this.il;
+				List<BoundaryColum> boundaries = this.il;
 				// Mode F takes its boundary conditions from im, and every other mode uses il.
-				if (mode == RM.F)
+				if (mode == eMeshCalcType.fValue)
 				{
 					boundaries = this.im;
 				}
@@ -1521,12 +1611,13 @@ namespace A
 			return heat;
 		}
 
-		internal static void V(List<GM> boundaries, HeatConduction2D heat, List<WM> openEdges, bool lettering)
+		internal static void V(List<BoundaryColum> boundaries, HeatConduction2D heat, List<WM> openEdges, bool lettering)
 		{
 			List<WM> unassigned = new List<WM>();
-			foreach (GM boundary in boundaries)
+			Dictionary<BoundaryColum, List<WM>> boundaryEdges = new Dictionary<BoundaryColum, List<WM>>();
+			foreach (BoundaryColum boundary in boundaries)
 			{
-				boundary.gz.Clear();
+				boundaryEdges[boundary] = new List<WM>();
 			}
 			foreach (WM edge in openEdges)
 			{
@@ -1540,10 +1631,10 @@ namespace A
 				}
 				Vector2 start = edge.hc.L();
 				Vector2 end = edge.hd.L();
-				GM boundary = LR.FindBoundary(boundaries, start, end, tolerance);
+				BoundaryColum boundary = LR.FindBoundary(boundaries, start, end, tolerance);
 				if (boundary != null)
 				{
-					boundary.gz.Add(edge);
+					boundaryEdges[boundary].Add(edge);
 				}
 				else
 				{
@@ -1565,34 +1656,43 @@ namespace A
 			}
 			if (lettering)
 			{
-				foreach (GM boundary in boundaries)
+				foreach (BoundaryColum boundary in boundaries)
 				{
-					BoundaryElement boundaryElement = boundary.hb as BoundaryElement;
+					BoundaryElement boundaryElement = boundary.owner as BoundaryElement;
 					if (boundaryElement != null)
 					{
 						boundaryElement.LetteringList.Clear();
 					}
 				}
 			}
-			foreach (GM boundary in boundaries)
+			foreach (BoundaryColum boundary in boundaries)
 			{
-				BoundaryElement boundaryElement = boundary.hb as BoundaryElement;
+				BoundaryElement boundaryElement = boundary.owner as BoundaryElement;
 				if (boundaryElement != null && lettering && boundaryElement.LetteringList.Count < 1)
 				{
 					boundaryElement.InitLettering();
 				}
 				// Only boundaries that received at least one edge take an index, so the indices
 				// stay consecutive with no gaps.
-				if (boundary.gz.Count > 0)
+				if (boundaryEdges[boundary].Count > 0)
 				{
-					boundary.ha = boundaryIndex;
-					foreach (WM edge in boundary.gz)
+					boundary.psiNumber = boundaryIndex;
+					// A convective column holds the coefficient 1/Rs and the surrounding
+					// temperature; the heat model takes the temperature and the resistance Rs.
+					double value = boundary.bcValue;
+					double rs = 0.0;
+					if (boundary.bcTyp == BCType.fvalue02_Flow)
 					{
-						heat.ExternStep004_SetBoundary(segmentIndex++, boundaryIndex, edge.hc.jb + 1, edge.hd.jb + 1, boundary.gx, boundary.gy, boundary.F);
+						value = boundary.bcTemp;
+						rs = 1.0 / boundary.bcValue;
+					}
+					foreach (WM edge in boundaryEdges[boundary])
+					{
+						heat.ExternStep004_SetBoundary(segmentIndex++, boundaryIndex, edge.hc.jb + 1, edge.hd.jb + 1, boundary.bcTyp, value, rs);
 					}
 					if (boundaryElement != null && lettering)
 					{
-						boundaryElement.SetLettering(boundary.L, boundaryIndex);
+						boundaryElement.SetLettering(boundary.line, boundaryIndex);
 					}
 					boundaryIndex++;
 				}
@@ -1657,11 +1757,11 @@ namespace A
 			{
 				int processed = 0;
 				int step = this.ij.Count / 10;
-				foreach (FR region in this.ii)
+				foreach (ForeignRegion region in this.ii)
 				{
 					// The region node lists are filled again during this pass, so they are emptied
 					// first to avoid stale nodes from an earlier run.
-					region.jj.Clear();
+					region.Nodes.Clear();
 				}
 				foreach (KM element in this.ij)
 				{
@@ -1739,24 +1839,24 @@ namespace A
 			return triangleCount;
 		}
 
-		private static GM FindBoundary(List<GM> boundaries, Vector2 start, Vector2 end, double tolerance)
+		private static BoundaryColum FindBoundary(List<BoundaryColum> boundaries, Vector2 start, Vector2 end, double tolerance)
 		{
-			foreach (GM boundary in boundaries)
+			foreach (BoundaryColum boundary in boundaries)
 			{
-				if (Vector2.OverlapingTwoLines(start, end, boundary.L.p1, boundary.L.p2, tolerance, -tolerance))
+				if (Vector2.OverlapingTwoLines(start, end, boundary.line.p1, boundary.line.p2, tolerance, -tolerance))
 				{
 					return boundary;
 				}
-				if (start.NearEqual(boundary.L.p1, tolerance))
+				if (start.NearEqual(boundary.line.p1, tolerance))
 				{
-					if (end.NearEqual(boundary.L.p2, tolerance))
+					if (end.NearEqual(boundary.line.p2, tolerance))
 					{
 						return boundary;
 					}
 				}
-				if (start.NearEqual(boundary.L.p2, tolerance))
+				if (start.NearEqual(boundary.line.p2, tolerance))
 				{
-					if (end.NearEqual(boundary.L.p1, tolerance))
+					if (end.NearEqual(boundary.line.p1, tolerance))
 					{
 						return boundary;
 					}
@@ -1765,7 +1865,7 @@ namespace A
 			return null;
 		}
 
-		private static void AddElement(HeatConduction2D heat, int material, ref int elementIndex, KM element, RM mode, bool active)
+		private static void AddElement(HeatConduction2D heat, int material, ref int elementIndex, KM element, eMeshCalcType mode, bool active)
 		{
 			if (element.hm.Length == 3)
 			{

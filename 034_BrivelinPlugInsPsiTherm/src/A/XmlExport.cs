@@ -9,7 +9,8 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Brivelin.PlugIns.PsiTherm;
 using Brivelin.PlugIns.PsiTherm.Elements;
-using Brivelin.PlugIns.PsiTherm.Printout;
+using Brivelin.PlugIns.PsiTherm.Items;
+using Brivelin.PlugIns.PsiTherm.L2DMatrix;
 
 namespace A
 {
@@ -315,7 +316,7 @@ namespace A
             // case.
             if (matrix.L2dMatrixLineList.Count > 0)
             {
-                string picturePath = string.Format(@"{0}_{1}_{2}\", projectName, calcNumber);
+                string picturePath = string.Format(@"{0}_{1}\", projectName, calcNumber);
                 AddPicture("Skalierung.png", item.L2dCalculation.PictureRoomDefiniton, picturePath, l2dCalculation);
 
 
@@ -331,7 +332,7 @@ namespace A
                 AddElement(header, "value8", matrix.L2dMatrixHeader.Value8);
                 l2dCalculation.AppendChild(header);
 
-                picturePath = string.Format(@"{0}_{1}_{2}\", projectName, calcNumber);
+                picturePath = string.Format(@"{0}_{1}\", projectName, calcNumber);
                 AddPicture("Skalierung.png", matrix.L2dMatrixHeader.PictureGradientColor, picturePath, header);
 
                 XmlNode matrixNode = xmlDoc.CreateElement("l2dmatrix");

@@ -32,7 +32,7 @@ using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Text;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 using Brivelin.PlugIns.PsiTherm.Forms;
-using Brivelin.PlugIns.PsiTherm.Printout;
+using Brivelin.PlugIns.PsiTherm.Mesh;
 using Brivelin.PlugIns.PsiTherm.V2D;
 using DraraLio;
 using DraraLio.Fem2DHeat;
@@ -692,7 +692,6 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			case BaseObjectEventDescription.Mirrored:
 			case BaseObjectEventDescription.Reshaped:
 			case BaseObjectEventDescription.ObjectChanged:
-			case BaseObjectEventDescription.ObjectChanged:
 			{
 				// Children of this detail rebuild only when the counter in Data is missing or
 				// below 2, so a batch notification rebuilds once.
@@ -836,7 +835,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// </summary>
 		internal static void DrawItems(BaseObject owner, Poly2ExList cont, ViewMan2D viewMan, LineProperties lineProps)
 		{
-			IPoly2ExEnumerator enumerator = cont.GetEnumerator();
+			IEnumerator<Poly2Ex> enumerator = cont.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -918,7 +917,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			return false;
 		}
 
-		internal void PlotData()
+		/// <summary>
+		/// Rebuilds the heat flow arrows of the flow plot with the grid distance and arrow length of
+		/// the properties.
+		/// </summary>
+		internal void CreateHeatFlowArrowPositions()
 		{
 			if (flowPlot == null)
 			{
@@ -935,7 +938,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			}
 		}
 
-		internal void PlotIso()
+		/// <summary>
+		/// Rebuilds the isotherms (with their lettering) and the heat flow lines of the plots with the
+		/// step distances of the properties.
+		/// </summary>
+		internal void FindPointIsoValue()
 		{
 			Vector2 vector = new Vector2();
 			Vector2 vector2 = new Vector2();
@@ -947,7 +954,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					((List<PlotIsoThermPoly>)femPlot.IsoLetteringList).Clear();
 					List<BoundaryElement> list = GetBounds(aInListLinesOnly: false);
 					Line2List line2List = new Line2List();
-					IPoly2ExEnumerator enumerator = BoundContur.GetEnumerator();
+					IEnumerator<Poly2Ex> enumerator = BoundContur.GetEnumerator();
 					try
 					{
 						while (enumerator.MoveNext())
@@ -1592,7 +1599,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							// without one, only the module flags are cleared.
 							if (aView != null)
 							{
-								bSymbol.SeparateToBaseObjects(aView.ViewMap, aView.ViewMap.ViewMan as ViewMan2D, false);
+								bSymbol.SeparateToBaseObjects(aView.ViewMap as ViewMapGeo, aView.ViewMap.ViewMan as ViewMan2D, false);
 							}
 						}
 					}
@@ -1707,7 +1714,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						}
 					}
 					Poly2ExList poly2ExList2 = new Poly2ExList();
-					IPoly2ExEnumerator polyEnumerator = poly2ExList.GetEnumerator();
+					IEnumerator<Poly2Ex> polyEnumerator = poly2ExList.GetEnumerator();
 					try
 					{
 						while (polyEnumerator.MoveNext())
@@ -1717,7 +1724,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							// that overlaps it. So for two overlapping areas of equal priority,
 							// both lose the overlap.
 							List<Poly2Ex> list2 = new List<Poly2Ex>();
-							IPoly2ExEnumerator polyEnumerator2 = poly2ExList.GetEnumerator();
+							IEnumerator<Poly2Ex> polyEnumerator2 = poly2ExList.GetEnumerator();
 							try
 							{
 								while (polyEnumerator2.MoveNext())
@@ -1920,7 +1927,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 								foreach (SuperElementPoly item2 in psiModuleElement3.SuperElements)
 								{
 									item2.BoundPolys.Clear();
-									IPoly2ExEnumerator boundEnumerator = psiModuleElement3.BoundContur.GetEnumerator();
+									IEnumerator<Poly2Ex> boundEnumerator = psiModuleElement3.BoundContur.GetEnumerator();
 									try
 									{
 										while (boundEnumerator.MoveNext())
@@ -2215,7 +2222,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// </summary>
 		private Vector2 PointInExistingBoundaryPoints(Vector2 aPoint, double defaultPointDistance)
 		{
-			IPoly2ExEnumerator enumerator = boundContur.GetEnumerator();
+			IEnumerator<Poly2Ex> enumerator = boundContur.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -2225,7 +2232,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					{
 						while (enumerator2.MoveNext())
 						{
-							IVector2Enumerator enumerator3 = enumerator2.Current.Points.GetEnumerator();
+							IEnumerator<Vector2> enumerator3 = enumerator2.Current.Points.GetEnumerator();
 							try
 							{
 								while (enumerator3.MoveNext())
@@ -2278,7 +2285,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		{
 			int num = 0;
 			double defaultPointDistance = 0.0005;
-			IPoly2ExEnumerator enumerator = boundContur.GetEnumerator();
+			IEnumerator<Poly2Ex> enumerator = boundContur.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -2292,7 +2299,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							for (int i = 0; i < current.Points.Count; i++)
 							{
 								int index = (i + 1) % current.Points.Count;
-								if (pt.OnLineSegment(current.Points[i], current.Points[index], defaultPointDistance))
+								if (pt.OnLineSegment(current.Points[i], current.Points[index], true, defaultPointDistance))
 								{
 									num++;
 									break;
@@ -2338,7 +2345,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				anAction = 2;
 				return new List<Line2>();
 			}
-			IPoly2ExEnumerator enumerator = boundContur.GetEnumerator();
+			IEnumerator<Poly2Ex> enumerator = boundContur.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -2349,11 +2356,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						while (enumerator2.MoveNext())
 						{
 							Poly2 current = enumerator2.Current;
-							if (current.IsPointInside(AdiabatLine.p1, contourToo: false, lineToo: false))
+							if (current.IsPointInside(AdiabatLine.p1, false, false))
 							{
 								b = true;
 							}
-							if (current.IsPointInside(AdiabatLine.p2, contourToo: false, lineToo: false))
+							if (current.IsPointInside(AdiabatLine.p2, false, false))
 							{
 								b2 = true;
 							}
@@ -2905,7 +2912,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		/// Counts distinct non-adiabatic boundary temperatures for the current calculation type; -1
 		/// on error.
 		/// </summary>
-		internal int CountWrongBoundaryDescriptions()
+		internal int CountMyTemperatureBCs()
 		{
 			try
 			{
@@ -3051,12 +3058,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			switch (PsiProps.CalcType)
 			{
 			case ePsiThermTypeOfCalculation.psiValue:
-				// This assigns the fvmHeat field through the property, while the local that is
-				// returned stays null.
-				FvmHeat2D = Mesh.CreateFvmHeat(eMeshCalcType.psiValue);
+				fvmHeat2D = FvmHeat2D = Mesh.CreateFvmHeat(eMeshCalcType.psiValue);
 				break;
 			case ePsiThermTypeOfCalculation.fValue:
-				FvmHeat2D = Mesh.CreateFvmHeat(eMeshCalcType.fValue);
+				fvmHeat2D = FvmHeat2D = Mesh.CreateFvmHeat(eMeshCalcType.fValue);
 				break;
 			}
 			return fvmHeat2D;
@@ -3107,7 +3112,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		public void RemoveAllReferences()
 		{
 			BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-			IGuidEnumerator enumerator = base.ReferencedGuids.GetEnumerator();
+			IEnumerator<Guid> enumerator = base.ReferencedGuids.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -3199,8 +3204,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				protoForm.ButtonBreakShow = true;
 				protoForm.ButtonContinueShow = false;
 				protoForm.Show();
-				Solver solver = new Solver(protoForm, aView, this);
-				if (!solver.Solve())
+				PsiFemCalcRunner solver = new PsiFemCalcRunner(protoForm, aView, this);
+				if (!solver.NewCalcFValProceed())
 				{
 					return false;
 				}
@@ -3387,7 +3392,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			}
 		}
 
-		internal static void SortClimaticBoundsByPsiNumber(List<BoundaryFlowEntry> boundFlows, BaseList<BoundaryItem> bList)
+		internal static void GetNodeTemperatureListOfBoundaryFlowEntryO(List<BoundaryFlowEntry> boundFlows, BaseList<BoundaryItem> bList)
 		{
 			foreach (BoundaryFlowEntry boundFlow in boundFlows)
 			{
@@ -3449,7 +3454,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			return baseObjectCollList;
 		}
 
-		internal static void TransferBoundaryTemperature(List<BoundaryFlowEntry> boundFlows, ref bool isFirstCalc, ref double minTemp, ref double maxTemp)
+		internal static void GetTemperaturValuesFromBoundaryFlowEntryOList(List<BoundaryFlowEntry> boundFlows, ref bool isFirstCalc, ref double minTemp, ref double maxTemp)
 		{
 			foreach (BoundaryFlowEntry boundFlow in boundFlows)
 			{
@@ -3616,6 +3621,135 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				}
 			}
 			return flowPlot;
+		}
+
+		/// <summary>
+		/// The heat flow arrows of the result; empty without a result.
+		/// </summary>
+		public PlotList<PlotHeatFlowVector> GetHeatFlowArrowPositions()
+		{
+			PlotHeatFlow plot = GetFlowPlot();
+			if (plot != null && plot.FlowVectors != null)
+			{
+				return plot.FlowVectors;
+			}
+			return new PlotList<PlotHeatFlowVector>();
+		}
+
+		/// <summary>
+		/// Calculates the detail again when asked to or when it holds no result; operationCanceled
+		/// tells whether the user broke the calculation off.
+		/// </summary>
+		public void UpdateCalculation(IView view, bool doRecalculation, ref bool operationCanceled)
+		{
+			operationCanceled = false;
+			if (!doRecalculation && IsCalculated())
+			{
+				return;
+			}
+			ClearCache();
+			DoWorkFEM(view, false, ref operationCanceled);
+		}
+
+		/// <summary>
+		/// Drops the mesh together with the solvers and results built on it, so the next step
+		/// meshes again.
+		/// </summary>
+		internal void ClearMeshFlag()
+		{
+			ClearCache();
+		}
+
+		/// <summary>
+		/// Meshes the detail again and sets up its heat conduction model for the current
+		/// calculation type.
+		/// </summary>
+		internal void RefreshFEM(IView aView)
+		{
+			if (mesh2D == null)
+			{
+				mesh2D = New2DMesh();
+			}
+			if (!AddOwnSingleValueFEMNetToMesh(aView))
+			{
+				return;
+			}
+			femHeat = mesh2D.CreateFemHeat(PsiProps.CalcType == ePsiThermTypeOfCalculation.fValue ? eMeshCalcType.fValue : eMeshCalcType.psiValue, null, null);
+			femPlot = null;
+			flowPlot = null;
+		}
+
+		/// <summary>
+		/// Sorts the thermal bridge objects of the list (not the detail itself): those that are
+		/// part of the calculation into pdObjects, the others into otherObjects.
+		/// </summary>
+		internal static void GetAllPsiObjects(BaseObjectCollList list, BaseObjectCollList pdObjects, BaseObjectCollList otherObjects)
+		{
+			foreach (IBaseObject obj in list)
+			{
+				IPsiThermElement psiElement = obj as IPsiThermElement;
+				if (psiElement == null || obj is PsiDetailElement)
+				{
+					continue;
+				}
+				if (psiElement.IsPartOfPsiTherm)
+				{
+					pdObjects.Add(obj);
+				}
+				else
+				{
+					otherObjects.Add(obj);
+				}
+			}
+		}
+
+		/// <summary>
+		/// The material areas (polygons and rectangles) of the detail's foil.
+		/// </summary>
+		internal BaseObjectCollList getSuperelementlist()
+		{
+			BaseObjectCollList superElements = new BaseObjectCollList();
+			if (Foil != null)
+			{
+				InitSortObjectsInScratchList(((BGroup)Foil).BaseObjectList, superElements, new BaseObjectCollList());
+			}
+			return superElements;
+		}
+
+		/// <summary>
+		/// Gives the detail the properties it lacks (the application's defaults).
+		/// </summary>
+		internal void RefreshProperties()
+		{
+			if (PsiProps == null)
+			{
+				PsiDetailProperties psiDetailProperties = Application.BaseProps.FindBaseProperties(typeof(PsiDetailElement), 0, typeof(PsiDetailProperties)) as PsiDetailProperties;
+				if (psiDetailProperties == null)
+				{
+					psiDetailProperties = new PsiDetailProperties(typeof(PsiDetailElement), 0);
+				}
+				Properties.Add(psiDetailProperties.Clone() as BaseProperties);
+			}
+			if (FillProps == null)
+			{
+				Filled2DProperties fillProps = Application.BaseProps.FindBaseProperties(typeof(PsiDetailElement), 0, typeof(Filled2DProperties)) as Filled2DProperties;
+				if (fillProps == null)
+				{
+					fillProps = new Filled2DProperties(typeof(PsiDetailElement), 0, Filled2DType.Poly);
+				}
+				Properties.Add(fillProps.Clone() as BaseProperties);
+			}
+		}
+
+		/// <summary>
+		/// Makes the given view the one that shows the detail.
+		/// </summary>
+		internal void SetView(IView view)
+		{
+			if (view != null && PsiProps != null)
+			{
+				PsiProps.SetViewName(view);
+			}
 		}
 
 		public HeatConduction2D FemHeat2D

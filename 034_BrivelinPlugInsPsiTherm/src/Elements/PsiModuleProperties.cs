@@ -12,8 +12,6 @@ using Torvolio.CyCore.Graphics2D;
 using Torvolio.PrilaZo.Configuration;
 using Brivelin.PlugIns.PsiTherm.Resources;
 using Torvolio.CaltaRa.Elements;
-using Brivelin.PlugIns.PsiTherm.Resources.Obi;
-using Brivelin.PlugIns.PsiTherm.Elements.Obi;
 
 
 namespace Brivelin.PlugIns.PsiTherm.Elements
@@ -42,7 +40,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             ModuleCalcType = ePsiThermModuleCalcType.none;
             BB2Typ = eModuleReferencTyp.window;
             IsAttachment = false;
-            this.Version = PsiTherm.Elements.Version.current;
+            this.Version = Elements.Version.current;
         }
 
         /// <summary>
@@ -115,7 +113,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch
             {
-                this.Version = PsiTherm.Elements.Version.before9_0_3;
+                this.Version = Elements.Version.before9_0_3;
             }
         }
 

@@ -89,11 +89,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         /// </summary>
         public override bool IsMutableBy(Modifications modification)
         {
-            // Resizing, rotating, frame-state changes and inserting or removing sorted elements
-            // are refused. Everything else is allowed.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Resized | Modifications.Rotated | Modifications.FrameStateChanged))
-                return false;
-            else if (FlagSet.AnyFlagsSet(modification, Modifications.InsertedSortedElement | Modifications.RemovedSortedElement))
+            // Resizing and rotating are refused. Everything else is allowed.
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Resized | Modifications.Rotated))
                 return false;
 
             return true;
@@ -301,7 +298,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             IList dlgDataList = AddDialogPages(args);
 
             // defines that all controls in the dialog obtain changed events and will result in the OnDataChanged event call to the pages
-            args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.MoveAndModify;
+            args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
 
             return (dlgDataList);
         }

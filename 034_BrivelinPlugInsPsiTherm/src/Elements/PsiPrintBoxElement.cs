@@ -55,6 +55,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             : base(info, context)
         {
         }
+        // The four corners of the base rect's outline.
+        private Vector3 p1 { get { return poly.Points[0]; } set { poly.Points[0] = value; } }
+        private Vector3 p2 { get { return poly.Points[1]; } set { poly.Points[1] = value; } }
+        private Vector3 p3 { get { return poly.Points[2]; } set { poly.Points[2] = value; } }
+        private Vector3 p4 { get { return poly.Points[3]; } set { poly.Points[3] = value; } }
+
         public virtual void CopyValuesTo(PsiPrintBoxElement des)
         {
        
@@ -83,11 +89,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         /// </summary>
         public override bool IsMutableBy(Modifications modification)
         {
-            // Inserting or removing sorted elements, and resizing, rotating or frame-state
-            // changes, are refused through this check. Resize is still overridden below.
-            if (FlagSet.AnyFlagsSet(modification, Modifications.InsertedSortedElement | Modifications.RemovedSortedElement))
-                return false;
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Resized | Modifications.Rotated | Modifications.FrameStateChanged))
+            // Resizing and rotating are refused through this check. Resize is still overridden
+            // below.
+            if (FlagSet.AnyFlagsSet(modification, Modifications.Resized | Modifications.Rotated))
                 return false;
 
             return true;
@@ -266,11 +270,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 return ResourceHelper.GetString("printbox_s");
             }
-            case TypeNameCase.CollPresentation:
+            case TypeNameCase.Plural:
             {
                 return ResourceHelper.GetString("printbox_s");
             }
-            case TypeNameCase.Context:
+            case TypeNameCase.Genitive:
             {
                 return ResourceHelper.GetString("printbox");
             }
@@ -370,7 +374,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         {
             // For start/end and inner points, one start/end drag point is returned with no link
             // points and no position.
-            if ((type == DragPoint.eType.StartOrEndPoint) || (type == DragPoint.eType.InnerPoint))
+            if ((type == DragPoint.eType.change_coordinates) || (type == DragPoint.eType.touch_point))
             {
                 DragPointList result = new DragPointList();
 
@@ -378,12 +382,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                 points.Add(p1);
                 foreach (Vector3 p in points)
                 {
-                    result.Add(new DragPoint() { Type = DragPoint.eType.StartOrEndPoint, LinkPoint1 = null, LinkPoint2 = null, IsModified = false });
+                    result.Add(new DragPoint() { Type = DragPoint.eType.change_coordinates, LinkPoint1 = null, LinkPoint2 = null, IsModified = false });
                 }
 
                 return result;
             }
-            else if (type == DragPoint.eType.Section)
+            else if (type == DragPoint.eType.change_edge_coordinates)
             {
                 // One section drag point is made per edge, joining each corner to the next. The
                 // modulo closes the ring, so the fourth edge runs from p4 back to p1.

@@ -11,8 +11,6 @@ using Torvolio.CyCore.Graphics2D;
 using Torvolio.PrilaZo.Configuration;
 using Brivelin.PlugIns.PsiTherm.Resources;
 using Torvolio.CaltaRa.Elements;
-using Brivelin.PlugIns.PsiTherm.Resources.Obi;
-using Brivelin.PlugIns.PsiTherm.Elements.Obi;
 
 
 namespace Brivelin.PlugIns.PsiTherm.Elements

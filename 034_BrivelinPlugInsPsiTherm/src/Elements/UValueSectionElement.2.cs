@@ -18,7 +18,8 @@ using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
-using Brivelin.PlugIns.PsiTherm.Dialogs;
+using Torvolio.CyNcStruct.Lib3D;
+using FenviVan.MelvaTix.GeoTools;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
@@ -276,7 +277,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                                                                                               V2DObjectBehaviorFlags.IsEnabled
                                                                                                 | V2DObjectBehaviorFlags.IsRender
                                                                                                 | V2DObjectBehaviorFlags.ShowBorder
-                                                                                                | V2DObjectBehaviorFlags.ShowInside
+                                                                                                | V2DObjectBehaviorFlags.VisisbleInFill
                                                                                                );
 
             v2DUValueSectionElement.UValueProps = this.UValProps;
@@ -513,7 +514,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             IList list = this.AddDialogPages(args);
 
             //handle adding and deleting automatically
-            args.PageDialog.DataEventHandling = PageEventHandlingType.GenericEventHandling | PageEventHandlingType.AllPossibleDataEventHandling;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
             
             return list;
         }
@@ -563,7 +564,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // Returns the first UValueSectionProperties in the property list, or null if there
                 // is none.
-                using (IBasePropertiesEnumerator iter = objectProps.GetEnumerator())
+                IBasePropertiesEnumerator iter = objectProps.GetEnumerator();
                 {
                     while (iter.MoveNext())
                     {
@@ -621,7 +622,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 
                 //#############################################################
 
-                PsiDetailElement.CL(foilObjects, superObjects, boundaryObjects);
+                PsiDetailElement.InitSortObjectsInScratchList(foilObjects, superObjects, boundaryObjects);
 
                 //#############################################################
 

@@ -153,7 +153,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         public UValueSectionProperties(Type baseObjectType, int subType)
             : base(baseObjectType, subType)
         {
-            filled2DType = Filled2DType.None;
+            filled2DType = Filled2DType.Poly;
             lineProps = new LineProperties();
             fillProps = new FillProperties();
         }
@@ -187,7 +187,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch
             {
-                filled2DType = Filled2DType.None;
+                filled2DType = Filled2DType.Poly;
                 lineProps = new LineProperties();
                 fillProps = new FillProperties();
             }
@@ -454,7 +454,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                 }
             }
             AECMaterial aecMaterial;
-            aecMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName(MaterialGroups.GENERIC), false, true);
+            aecMaterial = AECManager.MaterialDatabase.CreateMaterial(AECManager.MaterialDatabase.GetDefaultMaterialName("CyMaterial"), false, true);
             if (aecMaterial != null)
             {
                 int matIndex = Materials.Add(aecMaterial);

@@ -1,6 +1,6 @@
 using Torvolio.CyGUI.Base;
+using FenviVan.MelvaTix.Tools;
 using Brivelin.PlugIns.PsiTherm.Elements;
-using Brivelin.PlugIns.PsiTherm.Printout;
 using Infragistics.Win.Misc;
 using System;
 using System.ComponentModel;
@@ -137,7 +137,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			Infragistics.Win.Appearance appearance3 = new Infragistics.Win.Appearance();
 			Infragistics.Win.Appearance appearance4 = new Infragistics.Win.Appearance();
 			Infragistics.Win.Appearance appearance5 = new Infragistics.Win.Appearance();
-			this.txtPrintBorderTop = new Brivelin.AECPlus.Tools.BatiNumericBox();
+			this.txtPrintBorderTop = new FenviVan.MelvaTix.Tools.BatiNumericBox();
 			this.checkEditor1 = new Infragistics.Win.UltraWinEditors.UltraCheckEditor();
 			this.groupPrintBorderBox = new Infragistics.Win.Misc.UltraGroupBox();
 			this.groupPrintPixelBox = new Infragistics.Win.Misc.UltraGroupBox();
@@ -145,8 +145,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			this.labelPrintPixelHeight1 = new Infragistics.Win.Misc.UltraLabel();
 			this.labelPrintPixel1Height = new Infragistics.Win.Misc.UltraLabel();
 			this.labelPrintPixelWidth = new Infragistics.Win.Misc.UltraLabel();
-			this.numericPrintPixel1Height = new Brivelin.AECPlus.Tools.BatiNumericBox();
-			this.numericPrintPixel1Width = new Brivelin.AECPlus.Tools.BatiNumericBox();
+			this.numericPrintPixel1Height = new FenviVan.MelvaTix.Tools.BatiNumericBox();
+			this.numericPrintPixel1Width = new FenviVan.MelvaTix.Tools.BatiNumericBox();
 			this.btnPictureSettings = new Infragistics.Win.Misc.UltraButton();
 			this.groupPicProperties = new Infragistics.Win.Misc.UltraGroupBox();
 			((System.ComponentModel.ISupportInitialize)this.txtPrintBorderTop).BeginInit();
@@ -164,7 +164,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			// txtPrintBorderTop
 			// 
 			this.txtPrintBorderTop.BackColor = System.Drawing.Color.Transparent;
-			this.txtPrintBorderTop.BatiValueType = Brivelin.AECPlus.Tools.eBatiNumericValueType.PIXEL;
+			this.txtPrintBorderTop.BatiValueType = FenviVan.MelvaTix.Tools.eRennotraNumericValueType.PIXEL;
 			this.txtPrintBorderTop.LabelWidth = 40;
 			componentResourceManager.ApplyResources(this.txtPrintBorderTop, "numericPrintBorderTop");
 			this.txtPrintBorderTop.MaxValue = 9999.0;
@@ -236,7 +236,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			// numericPrintPixel1Height
 			// 
 			this.numericPrintPixel1Height.BackColor = System.Drawing.Color.Transparent;
-			this.numericPrintPixel1Height.BatiValueType = Brivelin.AECPlus.Tools.eBatiNumericValueType.FLAT;
+			this.numericPrintPixel1Height.BatiValueType = FenviVan.MelvaTix.Tools.eRennotraNumericValueType.FLAT;
 			this.numericPrintPixel1Height.LabelWidth = 40;
 			componentResourceManager.ApplyResources(this.numericPrintPixel1Height, "numericPrintPixel1Height");
 			this.numericPrintPixel1Height.MaxValue = 9999.0;
@@ -247,7 +247,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			// numericPrintPixel1Width
 			// 
 			this.numericPrintPixel1Width.BackColor = System.Drawing.Color.Transparent;
-			this.numericPrintPixel1Width.BatiValueType = Brivelin.AECPlus.Tools.eBatiNumericValueType.FLAT;
+			this.numericPrintPixel1Width.BatiValueType = FenviVan.MelvaTix.Tools.eRennotraNumericValueType.FLAT;
 			this.numericPrintPixel1Width.LabelWidth = 40;
 			componentResourceManager.ApplyResources(this.numericPrintPixel1Width, "numericPrintPixel1Width");
 			this.numericPrintPixel1Width.MaxValue = 9999.0;

@@ -9,6 +9,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
+using Application = System.Windows.Forms.Application;
 
 namespace Brivelin.PlugIns.PsiTherm.Forms
 {
@@ -28,7 +29,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
 		private PsiDetailElement parentElement;
 
-		internal A.NT CalculatePsiThermResults;
+		internal PsiFemCalcRunner CalculatePsiThermResults;
 
 		private BackgroundWorker workerAccess;
 
@@ -84,8 +85,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 		}
 
 		/// <summary>
-		/// Only descriptions "1" (new line) and "2" (append to the last line) are logged; every
-		/// other report is ignored.
+		/// Only the two descriptions the calculation sends its protocol text with (new line, append
+		/// to the last line) are logged; every other report is ignored.
 		/// </summary>
 		private void WorkerAccess_ProgressChanged(object sender, ProgressChangedEventArgs e)
 		{
@@ -93,12 +94,12 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			if (mesh2DEventArg != null)
 			{
 				string description = mesh2DEventArg.description;
-				if (description == "1")
+				if (description == A.ZT.L(45289))
 				{
 					this.Writeln(mesh2DEventArg.data as string, false);
 					return;
 				}
-				else if (description != "2")
+				else if (description != A.ZT.L(45304))
 				{
 					return;
 				}
@@ -161,10 +162,10 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 			this.e_HP = e;
 			try
 			{
-				this.CalculatePsiThermResults = new A.NT(this, this.Doc, this.parentElement, worker, e);
+				this.CalculatePsiThermResults = new PsiFemCalcRunner(this, this.Doc, this.parentElement, worker, e);
 				if (this.CalculatePsiThermResults != null)
 				{
-					if (!this.CalculatePsiThermResults.auy())
+					if (!this.CalculatePsiThermResults.NewCalcPsiProceed())
 					{
 						return false;
 					}

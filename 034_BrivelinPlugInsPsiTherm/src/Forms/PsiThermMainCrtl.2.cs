@@ -271,7 +271,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraLabel51 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel52 = new Infragistics.Win.Misc.UltraLabel();
             this.toolTip1 = new System.Windows.Forms.ToolTip(this.components);
-            this.listLabel1 = new evrilix.ListLabel14.ListLabel(this.components);
+            this.listLabel1 = new evrilix.ListLabel14.ListLabel();
+            this.components.Add(this.listLabel1);
             this.toolTip2 = new System.Windows.Forms.ToolTip(this.components);
             this.ultraPanel1.ClientArea.SuspendLayout();
             this.ultraPanel1.SuspendLayout();
@@ -427,7 +428,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             resources.ApplyResources(this.button1, A.ZT.L(45955));
             this.button1.Name = A.ZT.L(45955);
             this.button1.UseVisualStyleBackColor = true;
-            this.button1.Click += new System.EventHandler(this.button1_Click);
+            this.button1.Click += new System.EventHandler(this.OnViewActivated);
             // 
             // ultraExpandableGroupBox1
             // 
@@ -469,14 +470,14 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor1.Name = A.ZT.L(46125);
             this.numericEditor1.Value = 1d;
             this.numericEditor1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
-            this.numericEditor1.ValueChanged += new System.EventHandler(this.numericEditor1_ValueChanged);
+            this.numericEditor1.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // checkBox1
             // 
             resources.ApplyResources(this.checkBox1, A.ZT.L(46160));
             this.checkBox1.Name = A.ZT.L(46160);
             this.checkBox1.UseVisualStyleBackColor = true;
-            this.checkBox1.CheckedChanged += new System.EventHandler(this.checkBox1_CheckedChanged);
+            this.checkBox1.CheckedChanged += new System.EventHandler(this.OnMultiTempCheckedChanged);
             // 
             // numericEditor2
             // 
@@ -487,9 +488,9 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor2.Name = A.ZT.L(46189);
             this.numericEditor2.Value = 1d;
             this.numericEditor2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
-            this.numericEditor2.ValueChanged += new System.EventHandler(this.numericEditor2_ValueChanged);
-            this.numericEditor2.Enter += new System.EventHandler(this.numericEditor2_Enter);
-            this.numericEditor2.Leave += new System.EventHandler(this.numericEditor2_Leave);
+            this.numericEditor2.ValueChanged += new System.EventHandler(this.OnGeneLengthValidated);
+            this.numericEditor2.Enter += new System.EventHandler(this.OnGeneLengthEnter);
+            this.numericEditor2.Leave += new System.EventHandler(this.OnGeneLengthReset);
             // 
             // ultraGroupBox1
             // 
@@ -524,27 +525,27 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             valueListItem3});
             resources.ApplyResources(this.ultraOptionSet1, A.ZT.L(46400));
             this.ultraOptionSet1.Name = A.ZT.L(46400);
-            this.ultraOptionSet1.ValueChanged += new System.EventHandler(this.option_Changed);
-            this.ultraOptionSet1.Click += new System.EventHandler(this.option_Click);
+            this.ultraOptionSet1.ValueChanged += new System.EventHandler(this.OnCalculationOptionClicked);
+            this.ultraOptionSet1.Click += new System.EventHandler(this.OnOptionClicked);
             // 
             // ultraCheckEditor1
             // 
             resources.ApplyResources(this.ultraCheckEditor1, A.ZT.L(46443));
             this.ultraCheckEditor1.Name = A.ZT.L(46443);
-            this.ultraCheckEditor1.CheckedChanged += new System.EventHandler(this.option_Changed);
-            this.ultraCheckEditor1.Click += new System.EventHandler(this.option_Click);
+            this.ultraCheckEditor1.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
+            this.ultraCheckEditor1.Click += new System.EventHandler(this.OnOptionClicked);
             // 
             // ultraButton1
             // 
             resources.ApplyResources(this.ultraButton1, A.ZT.L(46476));
             this.ultraButton1.Name = A.ZT.L(46476);
-            this.ultraButton1.Click += new System.EventHandler(this.ultraButton1_Click);
+            this.ultraButton1.Click += new System.EventHandler(this.OnShowProtocolClicked);
             // 
             // ultraButton2
             // 
             resources.ApplyResources(this.ultraButton2, A.ZT.L(46495));
             this.ultraButton2.Name = A.ZT.L(46495);
-            this.ultraButton2.Click += new System.EventHandler(this.ultraButton2_Click);
+            this.ultraButton2.Click += new System.EventHandler(this.OnMultiTempSettingsClicked);
             // 
             // ultraLabel3
             // 
@@ -576,7 +577,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraButton3, A.ZT.L(46663));
             this.ultraButton3.Name = A.ZT.L(46663);
-            this.ultraButton3.Click += new System.EventHandler(this.ultraButton3_Click);
+            this.ultraButton3.Click += new System.EventHandler(this.OnPrintOutClicked);
             // 
             // ultraGroupBox2
             // 
@@ -592,7 +593,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraButton4, A.ZT.L(46737));
             this.ultraButton4.Name = A.ZT.L(46737);
-            this.ultraButton4.Click += new System.EventHandler(this.ultraButton4_Click);
+            this.ultraButton4.Click += new System.EventHandler(this.OnExtendedPrintOutClicked);
             // 
             // ultraLabel4
             // 
@@ -605,20 +606,20 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraButton5, A.ZT.L(46817));
             this.ultraButton5.Name = A.ZT.L(46817);
-            this.ultraButton5.Click += new System.EventHandler(this.ultraButton5_Click);
+            this.ultraButton5.Click += new System.EventHandler(this.OnSecondExtendedPrintOutClicked);
             // 
             // ultraButton6
             // 
             resources.ApplyResources(this.ultraButton6, A.ZT.L(46856));
             this.ultraButton6.Name = A.ZT.L(46856);
-            this.ultraButton6.Click += new System.EventHandler(this.ultraButton6_Click);
+            this.ultraButton6.Click += new System.EventHandler(this.OnPrintSettingsClicked);
             // 
             // ultraButton7
             // 
             resources.ApplyResources(this.ultraButton7, A.ZT.L(46881));
             this.ultraButton7.Name = A.ZT.L(46881);
-            this.ultraButton7.Click += new System.EventHandler(this.ultraButton7_Click);
-            this.ultraButton7.MouseDown += new System.Windows.Forms.MouseEventHandler(this.ultraButton7_MouseDown);
+            this.ultraButton7.Click += new System.EventHandler(this.OnLicensedPrintOutClicked);
+            this.ultraButton7.MouseDown += new System.Windows.Forms.MouseEventHandler(this.OnPrintOutMouseClick);
             // 
             // ultraExpandableGroupBox3
             // 
@@ -668,7 +669,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor3.MaxValue = 1d;
             this.numericEditor3.Name = A.ZT.L(47064);
             this.numericEditor3.Value = 0.7;
-            this.numericEditor3.ValueChanged += new System.EventHandler(this.value_ValueChanged);
+            this.numericEditor3.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraLabel6
             // 
@@ -725,7 +726,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor5.MinValue = -10000d;
             this.numericEditor5.Name = A.ZT.L(47228);
             this.numericEditor5.Value = 1d;
-            this.numericEditor5.ValueChanged += new System.EventHandler(this.groupValue_Changed);
+            this.numericEditor5.ValueChanged += new System.EventHandler(this.OnFRsiAutoCheckChanged);
             // 
             // ultraGroupBox5
             // 
@@ -745,7 +746,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraCheckEditor2, A.ZT.L(47272));
             this.ultraCheckEditor2.Name = A.ZT.L(47272);
-            this.ultraCheckEditor2.CheckedChanged += new System.EventHandler(this.groupValue_Changed);
+            this.ultraCheckEditor2.CheckedChanged += new System.EventHandler(this.OnFRsiAutoCheckChanged);
             // 
             // ultraLabel9
             // 
@@ -771,7 +772,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor6.MinValue = -10000d;
             this.numericEditor6.Name = A.ZT.L(47363);
             this.numericEditor6.Value = 1d;
-            this.numericEditor6.ValueChanged += new System.EventHandler(this.value_ValueChanged);
+            this.numericEditor6.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraLabel11
             // 
@@ -797,7 +798,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor7.MinValue = -10000d;
             this.numericEditor7.Name = A.ZT.L(47432);
             this.numericEditor7.Value = 1d;
-            this.numericEditor7.ValueChanged += new System.EventHandler(this.value_ValueChanged);
+            this.numericEditor7.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraGroupBox6
             // 
@@ -831,7 +832,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor8.MinValue = -10000d;
             this.numericEditor8.Name = A.ZT.L(47482);
             this.numericEditor8.Value = 1d;
-            this.numericEditor8.ValueChanged += new System.EventHandler(this.value_ValueChanged);
+            this.numericEditor8.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraLabel14
             // 
@@ -851,7 +852,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor9.Name = A.ZT.L(47522);
             this.numericEditor9.Value = 1d;
             this.numericEditor9.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
-            this.numericEditor9.ValueChanged += new System.EventHandler(this.value_ValueChanged);
+            this.numericEditor9.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraLabel15
             // 
@@ -871,7 +872,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor10.Name = A.ZT.L(47566);
             this.numericEditor10.Value = 1d;
             this.numericEditor10.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
-            this.numericEditor10.ValueChanged += new System.EventHandler(this.value_ValueChanged);
+            this.numericEditor10.ValueChanged += new System.EventHandler(this.OnFRsiValueChanged);
             // 
             // ultraLabel16
             // 
@@ -886,7 +887,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraCheckEditor3, A.ZT.L(47610));
             this.ultraCheckEditor3.Name = A.ZT.L(47610);
-            this.ultraCheckEditor3.CheckedChanged += new System.EventHandler(this.groupValue_Changed);
+            this.ultraCheckEditor3.CheckedChanged += new System.EventHandler(this.OnFRsiAutoCheckChanged);
             // 
             // ultraExpandableGroupBox4
             // 
@@ -908,7 +909,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraButton8, A.ZT.L(36453));
             this.ultraButton8.Name = A.ZT.L(36453);
-            this.ultraButton8.Click += new System.EventHandler(this.ultraButton8_Click);
+            this.ultraButton8.Click += new System.EventHandler(this.OnCreateFemFileClicked);
             // 
             // ultraExpandableGroupBox5
             // 
@@ -919,7 +920,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraExpandableGroupBox5.HeaderBorderStyle = Infragistics.Win.UIElementBorderStyle.Rounded4;
             this.ultraExpandableGroupBox5.HeaderPosition = Infragistics.Win.Misc.GroupBoxHeaderPosition.TopOutsideBorder;
             this.ultraExpandableGroupBox5.Name = A.ZT.L(47735);
-            this.ultraExpandableGroupBox5.Click += new System.EventHandler(this.ultraExpandableGroupBox5_Click);
+            this.ultraExpandableGroupBox5.Click += new System.EventHandler(this.OnLicenseCheck);
             // 
             // ultraExpandableGroupBoxPanel5
             // 
@@ -947,7 +948,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor11.Name = A.ZT.L(47839);
             this.numericEditor11.Value = 1d;
             this.numericEditor11.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
-            this.numericEditor11.ValueChanged += new System.EventHandler(this.numericEditor11_ValueChanged);
+            this.numericEditor11.ValueChanged += new System.EventHandler(this.OnHeatFlowArrowSettingsChanged);
             // 
             // ultraLabel17
             // 
@@ -966,7 +967,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor12.Name = A.ZT.L(47911);
             this.numericEditor12.Value = 1d;
             this.numericEditor12.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
-            this.numericEditor12.ValueChanged += new System.EventHandler(this.numericEditor11_ValueChanged);
+            this.numericEditor12.ValueChanged += new System.EventHandler(this.OnHeatFlowArrowSettingsChanged);
             // 
             // ultraLabel18
             // 
@@ -979,7 +980,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraCheckEditor4, A.ZT.L(47979));
             this.ultraCheckEditor4.Name = A.ZT.L(47979);
-            this.ultraCheckEditor4.CheckedChanged += new System.EventHandler(this.ultraCheckEditor4_CheckedChanged);
+            this.ultraCheckEditor4.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraTrackBar1
             // 
@@ -989,14 +990,14 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraTrackBar1.Name = A.ZT.L(48020);
             this.ultraTrackBar1.Value = 10;
             this.ultraTrackBar1.ValueObject = 10;
-            this.ultraTrackBar1.ValueChanged += new System.EventHandler(this.trackBar_ValueChanged);
-            this.ultraTrackBar1.MouseUp += new System.Windows.Forms.MouseEventHandler(this.trackBar_MouseUp);
+            this.ultraTrackBar1.ValueChanged += new System.EventHandler(this.OnValueChanged);
+            this.ultraTrackBar1.MouseUp += new System.Windows.Forms.MouseEventHandler(this.OnPanelMouseDown);
             // 
             // ultraCheckEditor5
             // 
             resources.ApplyResources(this.ultraCheckEditor5, A.ZT.L(48079));
             this.ultraCheckEditor5.Name = A.ZT.L(48079);
-            this.ultraCheckEditor5.CheckedChanged += new System.EventHandler(this.ultraCheckEditor5_CheckedChanged);
+            this.ultraCheckEditor5.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // numericEditor13
             // 
@@ -1007,13 +1008,13 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor13.MaxValue = 50d;
             this.numericEditor13.Name = A.ZT.L(48116);
             this.numericEditor13.Value = 10d;
-            this.numericEditor13.ValueChanged += new System.EventHandler(this.numericEditor13_ValueChanged);
+            this.numericEditor13.ValueChanged += new System.EventHandler(this.OnHeatFlowIsoStepCountChanged);
             // 
             // ultraCheckEditor6
             // 
             resources.ApplyResources(this.ultraCheckEditor6, A.ZT.L(48155));
             this.ultraCheckEditor6.Name = A.ZT.L(48155);
-            this.ultraCheckEditor6.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor6.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraLabel19
             // 
@@ -1068,25 +1069,25 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraCheckEditor7, A.ZT.L(48383));
             this.ultraCheckEditor7.Name = A.ZT.L(48383);
-            this.ultraCheckEditor7.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor7.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor8
             // 
             resources.ApplyResources(this.ultraCheckEditor8, A.ZT.L(48426));
             this.ultraCheckEditor8.Name = A.ZT.L(48426);
-            this.ultraCheckEditor8.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor8.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor9
             // 
             resources.ApplyResources(this.ultraCheckEditor9, A.ZT.L(48467));
             this.ultraCheckEditor9.Name = A.ZT.L(48467);
-            this.ultraCheckEditor9.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor9.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor10
             // 
             resources.ApplyResources(this.ultraCheckEditor10, A.ZT.L(48496));
             this.ultraCheckEditor10.Name = A.ZT.L(48496);
-            this.ultraCheckEditor10.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor10.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraButton9
             // 
@@ -1095,14 +1096,14 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             appearance20.BackColorDisabled = System.Drawing.Color.Transparent;
             this.ultraButton9.Appearance = appearance20;
             this.ultraButton9.Name = A.ZT.L(48537);
-            this.ultraButton9.Click += new System.EventHandler(this.ultraButton9_Click);
-            this.ultraButton9.MouseUp += new System.Windows.Forms.MouseEventHandler(this.ultraButton9_MouseUp);
+            this.ultraButton9.Click += new System.EventHandler(this.OnPictureSettingsClicked);
+            this.ultraButton9.MouseUp += new System.Windows.Forms.MouseEventHandler(this.OnPanelMouseDown);
             // 
             // ultraCheckEditor11
             // 
             resources.ApplyResources(this.ultraCheckEditor11, A.ZT.L(48584));
             this.ultraCheckEditor11.Name = A.ZT.L(48584);
-            this.ultraCheckEditor11.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor11.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraButton10
             // 
@@ -1111,19 +1112,19 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             appearance21.BackColorDisabled = System.Drawing.Color.Transparent;
             this.ultraButton10.Appearance = appearance21;
             this.ultraButton10.Name = A.ZT.L(48619);
-            this.ultraButton10.Click += new System.EventHandler(this.ultraButton10_Click);
+            this.ultraButton10.Click += new System.EventHandler(this.OnExtraDialogClicked);
             // 
             // ultraCheckEditor12
             // 
             resources.ApplyResources(this.ultraCheckEditor12, A.ZT.L(48654));
             this.ultraCheckEditor12.Name = A.ZT.L(48654);
-            this.ultraCheckEditor12.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor12.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor13
             // 
             resources.ApplyResources(this.ultraCheckEditor13, A.ZT.L(48699));
             this.ultraCheckEditor13.Name = A.ZT.L(48699);
-            this.ultraCheckEditor13.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor13.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraLabel21
             // 
@@ -1141,8 +1142,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor14.MaxValue = 1000d;
             this.numericEditor14.Name = A.ZT.L(48749);
             this.numericEditor14.Value = 1d;
-            this.numericEditor14.ValueChanging += new System.EventHandler(this.numericEditor14_ValueChanged);
-            this.numericEditor14.ValueChanged += new System.EventHandler(this.numericEditor14_ValueChanged);
+            this.numericEditor14.ValueChanging += new System.EventHandler(this.OnIsoStepDistanceChanged);
+            this.numericEditor14.ValueChanged += new System.EventHandler(this.OnIsoStepDistanceChanged);
             // 
             // ultraLabel22
             // 
@@ -1166,8 +1167,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraTrackBar2.Name = A.ZT.L(48838);
             this.ultraTrackBar2.Value = 10;
             this.ultraTrackBar2.ValueObject = 10;
-            this.ultraTrackBar2.ValueChanged += new System.EventHandler(this.trackBar_ValueChanged);
-            this.ultraTrackBar2.MouseUp += new System.Windows.Forms.MouseEventHandler(this.trackBar_MouseUp);
+            this.ultraTrackBar2.ValueChanged += new System.EventHandler(this.OnValueChanged);
+            this.ultraTrackBar2.MouseUp += new System.Windows.Forms.MouseEventHandler(this.OnPanelMouseDown);
             // 
             // ultraLabel24
             // 
@@ -1198,37 +1199,37 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             valueListItem6,
             valueListItem7});
             this.ultraComboEditor1.Name = A.ZT.L(48914);
-            this.ultraComboEditor1.SelectionChanged += new System.EventHandler(this.option_Changed);
+            this.ultraComboEditor1.SelectionChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor14
             // 
             resources.ApplyResources(this.ultraCheckEditor14, A.ZT.L(49073));
             this.ultraCheckEditor14.Name = A.ZT.L(49073);
-            this.ultraCheckEditor14.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor14.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor15
             // 
             resources.ApplyResources(this.ultraCheckEditor15, A.ZT.L(49104));
             this.ultraCheckEditor15.Name = A.ZT.L(49104);
-            this.ultraCheckEditor15.CheckedChanged += new System.EventHandler(this.ultraCheckEditor15_CheckedChanged);
+            this.ultraCheckEditor15.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor16
             // 
             resources.ApplyResources(this.ultraCheckEditor16, A.ZT.L(49135));
             this.ultraCheckEditor16.Name = A.ZT.L(49135);
-            this.ultraCheckEditor16.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor16.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor17
             // 
             resources.ApplyResources(this.ultraCheckEditor17, A.ZT.L(49168));
             this.ultraCheckEditor17.Name = A.ZT.L(49168);
-            this.ultraCheckEditor17.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor17.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraCheckEditor18
             // 
             resources.ApplyResources(this.ultraCheckEditor18, A.ZT.L(49209));
             this.ultraCheckEditor18.Name = A.ZT.L(49209);
-            this.ultraCheckEditor18.CheckedChanged += new System.EventHandler(this.option_Changed);
+            this.ultraCheckEditor18.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
             // 
             // ultraExpandableGroupBox7
             // 
@@ -1264,7 +1265,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraButton11, A.ZT.L(42566));
             this.ultraButton11.Name = A.ZT.L(42566);
-            this.ultraButton11.Click += new System.EventHandler(this.ultraButton11_Click);
+            this.ultraButton11.Click += new System.EventHandler(this.OnAdditionalOptionClicked);
             // 
             // ultraLabel25
             // 
@@ -1283,7 +1284,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor15.MaxValue = 10000d;
             this.numericEditor15.Name = A.ZT.L(49396);
             this.numericEditor15.Value = 1d;
-            this.numericEditor15.ValueChanged += new System.EventHandler(this.numericEditor15_ValueChanged);
+            this.numericEditor15.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel26
             // 
@@ -1316,7 +1317,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             resources.ApplyResources(this.ultraOptionSet2, A.ZT.L(49558));
             this.ultraOptionSet2.Name = A.ZT.L(49558);
             this.ultraOptionSet2.UseFlatMode = Infragistics.Win.DefaultableBoolean.True;
-            this.ultraOptionSet2.ValueChanged += new System.EventHandler(this.ultraOptionSet2_ValueChanged);
+            this.ultraOptionSet2.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraButton12
             // 
@@ -1325,7 +1326,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             appearance29.BackColorDisabled = System.Drawing.Color.Transparent;
             this.ultraButton12.Appearance = appearance29;
             this.ultraButton12.Name = A.ZT.L(49591);
-            this.ultraButton12.Click += new System.EventHandler(this.ultraButton12_Click);
+            this.ultraButton12.Click += new System.EventHandler(this.eHeadUndLAdialogtoolStripMenuItem_Click);
             // 
             // ultraGroupBox8
             // 
@@ -1341,11 +1342,8 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraCheckEditor19, A.ZT.L(49639));
             this.ultraCheckEditor19.Name = A.ZT.L(49639);
-            this.ultraCheckEditor19.CheckedChanged += new System.EventHandler(this.ultraCheckEditor19_CheckedChanged);
-            this.ultraCheckEditor19.CheckedValueChanged += new System.EventHandler(this.ultraCheckEditor19_CheckedValueChanged);
-            this.ultraCheckEditor19.MouseClick += new System.Windows.Forms.MouseEventHandler(this.ultraCheckEditor19_MouseClick);
-            this.ultraCheckEditor19.MouseEnter += new System.EventHandler(this.ultraCheckEditor19_MouseEnter);
-            this.ultraCheckEditor19.MouseHover += new System.EventHandler(this.ultraCheckEditor19_MouseHover);
+            this.ultraCheckEditor19.CheckedChanged += new System.EventHandler(this.OnCalculationOptionClicked);
+            this.ultraCheckEditor19.MouseClick += new System.Windows.Forms.MouseEventHandler(this.OnPanelMouseDown);
             // 
             // ultraLabel27
             // 
@@ -1375,7 +1373,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             resources.ApplyResources(this.ultraOptionSet3, A.ZT.L(49757));
             this.ultraOptionSet3.Name = A.ZT.L(49757);
             this.ultraOptionSet3.UseFlatMode = Infragistics.Win.DefaultableBoolean.True;
-            this.ultraOptionSet3.ValueChanged += new System.EventHandler(this.ultraOptionSet3_ValueChanged);
+            this.ultraOptionSet3.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraExpandableGroupBox8
             // 
@@ -1419,14 +1417,14 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             resources.ApplyResources(this.ultraButton13, A.ZT.L(49937));
             this.ultraButton13.Name = A.ZT.L(49937);
             this.toolTip2.SetToolTip(this.ultraButton13, resources.GetString(A.ZT.L(49964)));
-            this.ultraButton13.Click += new System.EventHandler(this.ultraButton13_Click);
+            this.ultraButton13.Click += new System.EventHandler(this.OnAdditionalOptionClicked);
             // 
             // ultraButton14
             // 
             resources.ApplyResources(this.ultraButton14, A.ZT.L(50007));
             this.ultraButton14.Name = A.ZT.L(50007);
             this.toolTip2.SetToolTip(this.ultraButton14, resources.GetString(A.ZT.L(50034)));
-            this.ultraButton14.Click += new System.EventHandler(this.ultraButton14_Click);
+            this.ultraButton14.Click += new System.EventHandler(this.OnAdditionalOptionClicked);
             // 
             // ultraLabel28
             // 
@@ -1446,7 +1444,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor16.Name = A.ZT.L(43671);
             this.toolTip2.SetToolTip(this.numericEditor16, resources.GetString(A.ZT.L(50077)));
             this.numericEditor16.Value = 0.08;
-            this.numericEditor16.ValueChanged += new System.EventHandler(this.parameter_ValueChanged);
+            this.numericEditor16.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel29
             // 
@@ -1474,7 +1472,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor17.Name = A.ZT.L(43993);
             this.toolTip2.SetToolTip(this.numericEditor17, resources.GetString(A.ZT.L(50215)));
             this.numericEditor17.Value = -1.5;
-            this.numericEditor17.ValueChanged += new System.EventHandler(this.parameter_ValueChanged);
+            this.numericEditor17.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel31
             // 
@@ -1488,7 +1486,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraTextEditor1, A.ZT.L(50324));
             this.ultraTextEditor1.Name = A.ZT.L(50324);
-            this.ultraTextEditor1.ValueChanged += new System.EventHandler(this.parameter_ValueChanged);
+            this.ultraTextEditor1.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel32
             // 
@@ -1508,7 +1506,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor18.Name = A.ZT.L(43758);
             this.toolTip2.SetToolTip(this.numericEditor18, resources.GetString(A.ZT.L(50376)));
             this.numericEditor18.Value = 0.12;
-            this.numericEditor18.ValueChanged += new System.EventHandler(this.parameter_ValueChanged);
+            this.numericEditor18.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel33
             // 
@@ -1536,7 +1534,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor19.Name = A.ZT.L(43849);
             this.toolTip2.SetToolTip(this.numericEditor19, resources.GetString(A.ZT.L(50518)));
             this.numericEditor19.Value = 0.04;
-            this.numericEditor19.ValueChanged += new System.EventHandler(this.parameter_ValueChanged);
+            this.numericEditor19.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel35
             // 
@@ -1550,7 +1548,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraButton15, A.ZT.L(50635));
             this.ultraButton15.Name = A.ZT.L(50635);
-            this.ultraButton15.Click += new System.EventHandler(this.ultraButton15_Click);
+            this.ultraButton15.Click += new System.EventHandler(this.OnAdditionalOptionClicked);
             // 
             // numericEditor20
             // 
@@ -1561,7 +1559,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.numericEditor20.MaxValue = 1000d;
             this.numericEditor20.Name = A.ZT.L(50660);
             this.numericEditor20.Value = 219d;
-            this.numericEditor20.ValueChanged += new System.EventHandler(this.parameter_ValueChanged);
+            this.numericEditor20.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel36
             // 
@@ -1582,7 +1580,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraRadioButton1.Name = A.ZT.L(50725);
             this.toolTip2.SetToolTip(this.ultraRadioButton1, resources.GetString(A.ZT.L(50748)));
             this.ultraRadioButton1.UseOsThemes = Infragistics.Win.DefaultableBoolean.False;
-            this.ultraRadioButton1.CheckedChanged += new System.EventHandler(this.radioButton_CheckedChanged);
+            this.ultraRadioButton1.CheckedChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraRadioButton2
             // 
@@ -1596,7 +1594,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraRadioButton2.Name = A.ZT.L(50787);
             this.toolTip2.SetToolTip(this.ultraRadioButton2, resources.GetString(A.ZT.L(50816)));
             this.ultraRadioButton2.UseOsThemes = Infragistics.Win.DefaultableBoolean.False;
-            this.ultraRadioButton2.CheckedChanged += new System.EventHandler(this.radioButton_CheckedChanged);
+            this.ultraRadioButton2.CheckedChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraRadioButton3
             // 
@@ -1609,7 +1607,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.ultraRadioButton3.Name = A.ZT.L(50861);
             this.toolTip2.SetToolTip(this.ultraRadioButton3, resources.GetString(A.ZT.L(50890)));
             this.ultraRadioButton3.UseOsThemes = Infragistics.Win.DefaultableBoolean.False;
-            this.ultraRadioButton3.CheckedChanged += new System.EventHandler(this.radioButton_CheckedChanged);
+            this.ultraRadioButton3.CheckedChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraExpandableGroupBox9
             // 
@@ -1678,7 +1676,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             resources.ApplyResources(this.ultraTextEditor7, A.ZT.L(51235));
             this.ultraTextEditor7.Name = A.ZT.L(51235);
-            this.ultraTextEditor7.ValueChanged += new System.EventHandler(this.ultraTextEditor7_ValueChanged);
+            this.ultraTextEditor7.ValueChanged += new System.EventHandler(this.OnValueChanged);
             // 
             // ultraLabel37
             // 
@@ -2028,7 +2026,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // 
             this.listLabel1.AutoPrinterSettingsStream = null;
             this.listLabel1.AutoProjectStream = null;
-            this.listLabel1.DataBindingMode = evrilix.Reporting.DataBindingMode.DelayLoad;
+            this.listLabel1.DataBindingMode = evrilix.ListLabel14.DataBindingMode.DelayLoad;
             this.listLabel1.DrilldownAvailable = true;
             this.listLabel1.EMFResolution = 100;
             this.listLabel1.FileRepository = null;
@@ -2038,7 +2036,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.listLabel1.PhantomSpace = 8203;
             this.listLabel1.PreviewControl = null;
             this.listLabel1.Printerless = false;
-            this.listLabel1.Unit = evrilix.Reporting.LlUnits.SystemDefault;
+            this.listLabel1.Unit = evrilix.ListLabel14.LlUnits.SysDefault;
             this.listLabel1.UseHardwareCopiesForLabels = false;
             this.listLabel1.UseTableSchemaForDesignMode = false;
             // 
@@ -2216,7 +2214,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox1;
         private Infragistics.Win.Misc.UltraLabel ultraLabel2;
         /// <summary>
-        /// ValueChanged and Click are both wired, to option_Changed and option_Click, and
+        /// ValueChanged and Click are both wired, to OnCalculationOptionClicked and OnOptionClicked, and
         /// ultraCheckEditor1 uses the same pair. One user click can therefore reach both handlers.
         /// </summary>
         private Infragistics.Win.UltraWinEditors.UltraOptionSet ultraOptionSet1;
@@ -2248,7 +2246,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox4;
         private Infragistics.Win.Misc.UltraLabel ultraLabel8;
         /// <summary>
-        /// Read-only, yet it still raises groupValue_Changed, so values written from code reach the
+        /// Read-only, yet it still raises OnFRsiAutoCheckChanged, so values written from code reach the
         /// same handler as the check boxes in its section.
         /// </summary>
         private Torvolio.CyGUI.Controls.NumericEditor numericEditor5;
@@ -2319,7 +2317,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.UltraWinEditors.UltraTrackBar ultraTrackBar2;
         private Infragistics.Win.Misc.UltraLabel ultraLabel24;
         /// <summary>
-        /// SelectionChanged feeds option_Changed, the handler shared with many check boxes. Its
+        /// SelectionChanged feeds OnCalculationOptionClicked, the handler shared with many check boxes. Its
         /// four items reuse data values that ultraOptionSet1 also uses.
         /// </summary>
         private Infragistics.Win.UltraWinEditors.UltraComboEditor ultraComboEditor1;
@@ -2342,8 +2340,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraButton ultraButton12;
         private Infragistics.Win.Misc.UltraGroupBox ultraGroupBox8;
         /// <summary>
-        /// Wired to five events (CheckedChanged, CheckedValueChanged, MouseClick, MouseEnter,
-        /// MouseHover), so one click can run several handlers.
+        /// Wired to CheckedChanged and MouseClick, so one click can run both handlers.
         /// </summary>
         private Infragistics.Win.UltraWinEditors.UltraCheckEditor ultraCheckEditor19;
         private Infragistics.Win.Misc.UltraLabel ultraLabel27;
@@ -2355,7 +2352,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraLabel ultraLabel28;
         /// <summary>
         /// Range is -1000 to 1000 with two decimals. numericEditor17 to 19 share this range and
-        /// parameter_ValueChanged, starting at 0.08, -1.5, 0.12 and 0.04.
+        /// OnValueChanged, starting at 0.08, -1.5, 0.12 and 0.04.
         /// </summary>
         private Torvolio.CyGUI.Controls.NumericEditor numericEditor16;
         private Infragistics.Win.Misc.UltraLabel ultraLabel29;
@@ -2371,7 +2368,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.Misc.UltraLabel ultraLabel35;
         private Infragistics.Win.Misc.UltraButton ultraButton15;
         /// <summary>
-        /// Whole numbers only, at most 1000, starting at 219. It feeds parameter_ValueChanged like
+        /// Whole numbers only, at most 1000, starting at 219. It feeds OnValueChanged like
         /// the other curve inputs in its section.
         /// </summary>
         private Torvolio.CyGUI.Controls.NumericEditor numericEditor20;
@@ -2379,7 +2376,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         private Infragistics.Win.UltraWinEditors.UltraRadioButton ultraRadioButton1;
         /// <summary>
         /// Groups ultraRadioButton1 to 3 so that only one is checked at a time. All three share
-        /// radioButton_CheckedChanged, which therefore also runs for the button being unchecked.
+        /// OnValueChanged, which therefore also runs for the button being unchecked.
         /// </summary>
         private Infragistics.Win.UltraWinEditors.UltraRadioButtonGroupManager ultraRadioButtonGroupManager1;
         private Infragistics.Win.UltraWinEditors.UltraRadioButton ultraRadioButton2;
@@ -2443,7 +2440,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// Delay-load binding with no preset project or printer stream. GenericMaximumRecordCount
         /// of -1 is passed to the component as set here.
         /// </summary>
-        private evrilix.ListLabel14.ListLabel listLabel1;
+        internal evrilix.ListLabel14.ListLabel listLabel1;
         private System.Windows.Forms.ToolTip toolTip2;
     }
 }

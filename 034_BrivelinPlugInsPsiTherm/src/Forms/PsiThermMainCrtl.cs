@@ -4,13 +4,156 @@ using Infragistics.Win;
 using A;
 using Torvolio.CyCore;
 using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
 using Brivelin.PlugIns.PsiTherm.Elements;
-using Brivelin.PlugIns.PsiTherm.Printout;
 
 namespace Brivelin.PlugIns.PsiTherm.Forms
 {
     public partial class PsiThermMainCrtl : UserControl
     {
+        /// <summary>
+        /// Set while atu(false) writes the properties into the controls, so the control events
+        /// raised by that do not write back.
+        /// </summary>
+        private bool xp;
+
+        private bool xt;
+
+        private IView theViewRef;
+
+        private PsiDetailProperties psiDetailProps;
+
+        /// <summary>
+        /// Raised for actions that need a new calculation, mesh, printout or file
+        /// (ePsiEventArgsDescription.eClickedAndClearMesh, eClickedPrintOut, ...).
+        /// </summary>
+        public event PsiThermEvents.OnChangeCalculatePropertiesEventHandler OnChangeCalculateProperties;
+
+        /// <summary>
+        /// Raised before (eClick) and after (eClicked) drawing options are stored.
+        /// </summary>
+        public event PsiThermEvents.OnChangeDrawingPropertiesEventHandler OnChangeDrawingProperties;
+
+        public PsiThermMainCrtl()
+        {
+            InitializeComponent();
+        }
+
+        /// <summary>
+        /// The view whose detail the panel shows; null until SetPsiDetailPropertiesReference.
+        /// </summary>
+        internal IView TheViewRef
+        {
+            get { return theViewRef; }
+        }
+
+        /// <summary>
+        /// The detail properties the panel edits.
+        /// </summary>
+        internal PsiDetailProperties PsiDetailProps
+        {
+            get { return psiDetailProps; }
+        }
+
+        /// <summary>
+        /// Binds the panel to the detail properties of a view and shows their values.
+        /// </summary>
+        internal void SetPsiDetailPropertiesReference(PsiDetailProperties detailProps, IView view)
+        {
+            psiDetailProps = detailProps;
+            theViewRef = view;
+            atu(false);
+        }
+
+        private PsiDetailProperties atw()
+        {
+            return psiDetailProps;
+        }
+
+        /// <summary>
+        /// true: stores the calculation and drawing values of the controls in the properties;
+        /// the fRsi values and their automatic flags are stored by their own handlers only.
+        /// false: shows all values of the properties in the controls.
+        /// </summary>
+        internal UpdateDialogDataResult atu(bool updateData)
+        {
+            PsiDetailProperties props = atw();
+            if (props == null)
+                return UpdateDialogDataResult.NoOperation;
+
+            if (updateData)
+            {
+                if (ultraOptionSet1.CheckedIndex >= 0)
+                    props.CalcType = (ePsiThermTypeOfCalculation)ultraOptionSet1.CheckedIndex;
+                props.CalcWithMultiTemp = checkBox1.Checked;
+                props.GeneLength = numericEditor2.Value;
+                props.DrawHeatFlowArrowMaxLen = numericEditor11.Value;
+                props.DrawHeatFlowArrowGridDist = numericEditor12.Value;
+                props.DrawHeatFlowIsoStepCount = (int)numericEditor13.Value;
+                props.DrawIsoStepDistance = numericEditor14.Value;
+                return UpdateDialogDataResult.DataValidated;
+            }
+
+            xp = true;
+            try
+            {
+                ultraOptionSet1.CheckedIndex = (int)props.CalcType;
+                numericEditor2.Value = props.GeneLength;
+                numericEditor3.Value = props.FRsiMinValue;
+                ultraCheckEditor2.Checked = props.FRsiAutoTiTe;
+                numericEditor6.Value = props.FRsiTe;
+                numericEditor7.Value = props.FRsiTi;
+                ultraCheckEditor3.Checked = props.FRsiAutoTsi;
+                numericEditor8.Value = props.FRsiTsi;
+                numericEditor9.Value = props.FRsiPosX;
+                numericEditor10.Value = props.FRsiPosY;
+                numericEditor11.Value = props.DrawHeatFlowArrowMaxLen;
+                numericEditor12.Value = props.DrawHeatFlowArrowGridDist;
+                numericEditor13.Value = props.DrawHeatFlowIsoStepCount;
+                numericEditor14.Value = props.DrawIsoStepDistance;
+                // Last, because its handler has no xp guard and stores the controls (atu(true)).
+                checkBox1.Checked = props.CalcWithMultiTemp;
+            }
+            finally
+            {
+                xp = false;
+            }
+            return UpdateDialogDataResult.DialogUpdated;
+        }
+
+        private void F(PsiEventArgs e)
+        {
+            if (OnChangeCalculateProperties != null)
+                OnChangeCalculateProperties(e);
+        }
+
+        private void L(PsiEventArgs e)
+        {
+            if (OnChangeDrawingProperties != null)
+                OnChangeDrawingProperties(e);
+        }
+
+        /// <summary>
+        /// Asks the question with Yes/No; true when the user answers Yes.
+        /// </summary>
+        private bool F(string question)
+        {
+            return MessageBox.Show(question, Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes;
+        }
+
+        /// <summary>
+        /// Returns the editor's value and sets changed when it differs from the stored value by
+        /// more than 0.00001; otherwise the stored value is kept.
+        /// </summary>
+        private static double L(double storedValue, NumericEditor editor, ref bool changed)
+        {
+            double value = editor.Value;
+            if (Math.Abs(value - storedValue) <= 0.00001)
+                return storedValue;
+            changed = true;
+            return value;
+        }
+
         private void OnFRsiValueChanged(object sender, EventArgs e)
         {
             if (xp)
@@ -34,23 +177,23 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 // values typed into them never reach the properties.
                 if (!currentDialogProps.FRsiAutoTsi)
                 {
-                    if (sender == aby)
-                        currentDialogProps.FRsiPosX = L(currentDialogProps.FRsiPosX, aby, ref changeProp);
-                    if (sender == aca)
-                        currentDialogProps.FRsiPosY = L(currentDialogProps.FRsiPosY, aca, ref changeProp);
-                    if (sender == acc)
-                        currentDialogProps.FRsiTsi = L(currentDialogProps.FRsiTsi, acc, ref changeProp);
+                    if (sender == numericEditor9)
+                        currentDialogProps.FRsiPosX = L(currentDialogProps.FRsiPosX, numericEditor9, ref changeProp);
+                    if (sender == numericEditor10)
+                        currentDialogProps.FRsiPosY = L(currentDialogProps.FRsiPosY, numericEditor10, ref changeProp);
+                    if (sender == numericEditor8)
+                        currentDialogProps.FRsiTsi = L(currentDialogProps.FRsiTsi, numericEditor8, ref changeProp);
                 }
                 // Likewise, Te and Ti are only taken from the controls while FRsiAutoTiTe is off.
                 if (!currentDialogProps.FRsiAutoTiTe)
                 {
-                    if (sender == acm)
-                        currentDialogProps.FRsiTe = L(currentDialogProps.FRsiTe, acm, ref changeProp);
-                    if (sender == acj)
-                        currentDialogProps.FRsiTi = L(currentDialogProps.FRsiTi, acj, ref changeProp);
+                    if (sender == numericEditor6)
+                        currentDialogProps.FRsiTe = L(currentDialogProps.FRsiTe, numericEditor6, ref changeProp);
+                    if (sender == numericEditor7)
+                        currentDialogProps.FRsiTi = L(currentDialogProps.FRsiTi, numericEditor7, ref changeProp);
                 }
-                if (sender == acw)
-                    currentDialogProps.FRsiMinValue = L(currentDialogProps.FRsiMinValue, acw, ref changeProp);
+                if (sender == numericEditor3)
+                    currentDialogProps.FRsiMinValue = L(currentDialogProps.FRsiMinValue, numericEditor3, ref changeProp);
 
                 // changeProp is only set by L when a value actually differs, so the mesh is
                 // cleared only on a real change and not on every event.
@@ -85,12 +228,12 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             if (currentDialogProps == null)
                 return;
 
-            if (sender == abx)
+            if (sender == ultraCheckEditor3)
             {
                 #region
                 // Confirmation is only asked when the checkbox disagrees with the stored flag; if
                 // the user declines, atu(false) refreshes the panel from the unchanged properties.
-                if (currentDialogProps.FRsiAutoTsi != abx.Checked)
+                if (currentDialogProps.FRsiAutoTsi != ultraCheckEditor3.Checked)
                 {
                     if (!F(ResourceHelper.GetString(ZT.L(21884))))
                     {
@@ -100,14 +243,14 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 }
                 // The mesh is cleared whenever this branch is reached, even if the flag was
                 // already equal to the checkbox.
-                currentDialogProps.FRsiAutoTsi = abx.Checked;
+                currentDialogProps.FRsiAutoTsi = ultraCheckEditor3.Checked;
                 F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
                 #endregion
             }
-            if (sender == acn)
+            if (sender == ultraCheckEditor2)
             {
                 #region
-                if (currentDialogProps.FRsiAutoTiTe != acn.Checked)
+                if (currentDialogProps.FRsiAutoTiTe != ultraCheckEditor2.Checked)
                 {
                     if (!F(ResourceHelper.GetString(ZT.L(21884))))
                     {
@@ -115,7 +258,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                         return;
                     }
                 }
-                currentDialogProps.FRsiAutoTiTe = acn.Checked;
+                currentDialogProps.FRsiAutoTiTe = ultraCheckEditor2.Checked;
                 F(new PsiEventArgs(sender, this, ePsiEventArgsDescription.eClickedAndClearMesh));
                 #endregion
             }
@@ -137,7 +280,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // the difference would always be zero and isotherms would never be rebuilt. The
             // 0.00001 tolerance ignores rounding noise, so 0.5 against 0.500001 counts as
             // unchanged.
-            bool recreateIsohermen = Math.Abs(yz.Value - currentDialogProps.DrawIsoStepDistance) > 0.00001;
+            bool recreateIsohermen = Math.Abs(numericEditor14.Value - currentDialogProps.DrawIsoStepDistance) > 0.00001;
 
 
             UpdateDialogDataResult result = atu(true);
@@ -156,7 +299,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
             // Same order as for the step distance: compare first, then store, then request the
             // redraw.
-            bool recreateIsohermen = Math.Abs(abm.Value - currentDialogProps.DrawHeatFlowIsoStepCount) > 0.00001;
+            bool recreateIsohermen = Math.Abs(numericEditor13.Value - currentDialogProps.DrawHeatFlowIsoStepCount) > 0.00001;
 
             UpdateDialogDataResult result = atu(true);
             if (recreateIsohermen)
@@ -187,7 +330,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
             // Arrows are rebuilt when either the maximum length or the grid distance changed
             // beyond the tolerance; both are read before atu stores them.
-            bool recreateArrows = Math.Abs(ade.Value - currentDialogProps.DrawHeatFlowArrowMaxLen) > 0.00001 || Math.Abs(adg.Value - currentDialogProps.DrawHeatFlowArrowGridDist) > 0.00001;
+            bool recreateArrows = Math.Abs(numericEditor11.Value - currentDialogProps.DrawHeatFlowArrowMaxLen) > 0.00001 || Math.Abs(numericEditor12.Value - currentDialogProps.DrawHeatFlowArrowGridDist) > 0.00001;
 
             UpdateDialogDataResult result = atu(true);
             if (recreateArrows)
@@ -204,10 +347,10 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
         internal bool IsFeatureLocked()
         {
-            return IsFeatureLocked(true);
+            return atv(true);
         }
 
-        internal bool IsFeatureLocked(bool showMessage)
+        internal bool atv(bool showMessage)
         {
             if (PsiTherm.al == 0)
                 return false;
@@ -221,7 +364,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             return flag;
         }
 
-        internal bool IsPrintFeatureLocked(bool showMessage)
+        internal bool atz(bool showMessage)
         {
             if (PsiTherm.al == 0)
                 return false;
@@ -237,7 +380,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
         private bool IsPrintFeatureLocked()
         {
-            return IsPrintFeatureLocked(true);
+            return atz(true);
         }
 
         private void OnPrintOutClicked(object sender, EventArgs e)
@@ -359,7 +502,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         /// Every missing link in the view chain yields null, and any exception is swallowed and
         /// also yields null, so callers only need to check for null.
         /// </summary>
-        internal PsiDetailElement FindDetailElement()
+        internal PsiDetailElement atx()
         {
             try
             {
@@ -382,7 +525,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
 
         private void OnShowProtocolClicked(object sender, EventArgs e)
         {
-            PsiDetailElement psiDetailElement = FindDetailElement();
+            PsiDetailElement psiDetailElement = atx();
             if (psiDetailElement != null)
                 psiDetailElement.ShowCalculationProtocol();
         }
@@ -410,11 +553,11 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             // The warning appears only if the length differs by more than 0.0001 and the
             // calculation type is fValue; the value itself is not rejected. xt is always cleared
             // afterwards.
-            if (Math.Abs(zr.Value - currentDialogProps.GeneLength) > 0.0001 && xt)
+            if (Math.Abs(numericEditor2.Value - currentDialogProps.GeneLength) > 0.0001 && xt)
             {
                 if (currentDialogProps.CalcType == ePsiThermTypeOfCalculation.fValue)
                 {
-                    MessageBox.Show(ResourceHelper.GetString(ZT.L(23354)), zm.Text,
+                    MessageBox.Show(ResourceHelper.GetString(ZT.L(23354)), ultraExpandableGroupBox1.Text,
                                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 }
             }
@@ -449,7 +592,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
                 if (currentDialogProps == null)
                     return;
                 currentDialogProps.CalcWithMultiTemp = false;
-                aab.Checked = false;
+                checkBox1.Checked = false;
                 return;
             }
 
@@ -474,16 +617,16 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         {
             try
             {
-                PsiDetailElement psiDetailElement = FindDetailElement();
+                PsiDetailElement psiDetailElement = atx();
                 if (psiDetailElement == null)
                 {
-                    // With no detail element in the view, acu is shown and PsiTherm.L is not
+                    // With no detail element in the view, button1 is shown and PsiTherm.OnChangedView is not
                     // called.
-                    acu.Visible = true;
+                    button1.Visible = true;
                     return;
                 }
 
-                PsiTherm.L(sender, e);
+                PsiTherm.OnChangedView(sender, e);
             }
             catch
             {
@@ -495,7 +638,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             if (IsFeatureLocked())
                 return;
 
-            PsiDetailElement psiDetailElement = FindDetailElement();
+            PsiDetailElement psiDetailElement = atx();
             if (psiDetailElement == null) return;
             var psiProps = psiDetailElement.PsiProps;
             if (psiProps == null) return;
@@ -508,10 +651,10 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
         {
             if (disposing)
             {
-                // xu is disposed together with the control because it is not part of the designer
-                // component list.
-                if (xu != null)
-                    xu.Dispose();
+                // The designer's component container owns the tooltips, the List & Label component
+                // and the radio button group manager.
+                if (components != null)
+                    components.Dispose();
             }
             base.Dispose(disposing);
         }

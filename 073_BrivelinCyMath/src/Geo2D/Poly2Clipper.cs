@@ -25,7 +25,7 @@ namespace Torvolio.CyMath.Geo2D
     /// <summary>
     /// Decimal places the coordinates are kept to while clipping.
     /// </summary>
-    const int Precision = 6;
+    const int Precision = 8;
 
     #region Clip
 

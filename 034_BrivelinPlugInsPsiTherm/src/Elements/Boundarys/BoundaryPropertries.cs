@@ -174,7 +174,6 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Boundarys
             base.GetObjectData(info, context);
 
             info.AddValue("data.type", data.type);
-            info.AddValue("data.type", data.type);
             info.AddValue("data.name", data.name);
             info.AddValue("data.name2", data.name2);
             info.AddValue("data.psiTemp", data.psiTemp);

@@ -19,6 +19,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 	using Torvolio.CyCore.Dragging;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyCore.Text;
+	using ResourceHelper = Brivelin.PlugIns.PsiTherm.ResourceHelper;
 
 
 	[Serializable]
@@ -122,11 +123,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 		public override Boolean IsMutableBy( Modifications modification )
 		{
-			if (modification.AnyFlagsSet(Modifications.Rotate|
-											Modifications.Transform|
-											Modifications.TRANSFORMED_2D|
-											Modifications.TRANSFORMED_3D|
-											Modifications.REFERENCE_OBJECTS_MODIFIED))
+			if (FlagSet.AnyFlagsSet(modification, Modifications.Rotate|
+											Modifications.Transform))
 				return false;
 			return true;
 		}
@@ -434,7 +432,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
             args.PageDialog.Text = ResourceHelper.GetString(A.ZT.L(4143));
 			System.Collections.IList result = this.AddDialogPages( args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.SendAllEventsToParent;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataParent;
 			return result;
 		}
 
@@ -585,14 +583,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
         public override DragPointList GetDragPoints(DragPoint.eType type)
         {
             Poly3 P = GetBoxPoly3();
-            if (type == DragPoint.eType.TYPE_FREE_POINT || type == DragPoint.eType.TYPE_VERTEX_2D_POLY)
+            if (type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point)
             {
                 DragPointList V = new DragPointList();
                 foreach (Vector3 A in P.Points)
                 {
                     V.Add(new DragPoint
                     {
-                        Type = DragPoint.eType.TYPE_FREE_POINT,
+                        Type = DragPoint.eType.change_coordinates,
                         LinkPoint1 = null,
                         LinkPoint2 = null,
                         IsModified = false
@@ -601,7 +599,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
                 return V;
             }
-            else if (type == DragPoint.eType.TYPE_LINE_2D_POLY)
+            else if (type == DragPoint.eType.change_edge_coordinates)
             {
                 DragPointList B = new DragPointList();
                 int dxCntPoints = P.Points.Count;

@@ -118,13 +118,13 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 		public override bool IsMutableBy(Modifications modification)
 		{
-			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.CreateDelete))
+			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.Delete | Modifications.Copy))
 				return true;
 
-			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.ObjectProperties))
+			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.AssignProperties))
 				return true;
 
-			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.GeometricProperties))
+			if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, Modifications.Move | Modifications.Rotate | Modifications.Resize | Modifications.Transform | Modifications.MoveVertex))
 				return true;
 
 			return false;
@@ -136,17 +136,17 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			{
 				case BaseObjectEventDescription.ObjectChanged :
 					break;
-				case BaseObjectEventDescription.ObjectChanged :
+				case BaseObjectEventDescription.ObjectUpdated :
 					break;
 				case BaseObjectEventDescription.ObjectDeleted :
 					break;
-				case BaseObjectEventDescription.UndoRedoNodeCreated :
+				case BaseObjectEventDescription.ObjectUndoInserted :
 					break;
-				case BaseObjectEventDescription.ZLengthChanged  :
+				case BaseObjectEventDescription.ObjectResized :
 					break;
-				case BaseObjectEventDescription.ZPositionChanged :
+				case BaseObjectEventDescription.ObjectMoved :
 					break;
-				case BaseObjectEventDescription.ZMaterialChanged :
+				case BaseObjectEventDescription.MaterialUpdated :
 					break;
 			}
 		}
@@ -270,12 +270,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 		public override DragPointList GetDragPoints(DragPoint.eType type)
 		{
-			if (type == DragPoint.eType.Project || type == DragPoint.eType.Individual)
+			if (type == DragPoint.eType.change_coordinates || type == DragPoint.eType.touch_point)
 			{
 				DragPointList dragPs = new DragPointList ();
-				dragPs.Add (new DragPoint () { Type = DragPoint.eType.Project, LinkPoint1 = point1, LinkPoint2 = null, IsModified = false });
-				dragPs.Add (new DragPoint () { Type = DragPoint.eType.Project, LinkPoint1 = point2, LinkPoint2 = null, IsModified = false });
-				dragPs.Add (new DragPoint () { Type = DragPoint.eType.Project, LinkPoint1 = point3, LinkPoint2 = null, IsModified = false });
+				dragPs.Add (new DragPoint () { Type = DragPoint.eType.change_coordinates, LinkPoint1 = point1, LinkPoint2 = null, IsModified = false });
+				dragPs.Add (new DragPoint () { Type = DragPoint.eType.change_coordinates, LinkPoint1 = point2, LinkPoint2 = null, IsModified = false });
+				dragPs.Add (new DragPoint () { Type = DragPoint.eType.change_coordinates, LinkPoint1 = point3, LinkPoint2 = null, IsModified = false });
 				dragPs.IsClosedPoly = false;
 
 				return dragPs;
@@ -1578,7 +1578,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 			poCurve2.Points.Add(new Vector3(point1));
 			int ins21		= poCurve2.Points.Add(new Vector3(point2));
-			int ins22		= poCurve2.Points.Add(new Vector3(point3));
+			int ins23		= poCurve2.Points.Add(new Vector3(point3));
 
 			return poCurve2;
 		}
@@ -1632,7 +1632,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 			System.Collections.IList list = AddDialogPages(args);
 
-			args.PageDialog.DataEventHandling	= PageEventHandlingType.UseBaseObjectNamespace | PageEventHandlingType.NeedFoilRecalculation;
+			args.PageDialog.DataEventHandling	= PageEventHandlingType.FirstPageDataObject;
 
 			return list;
 		}
@@ -1817,7 +1817,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 				// View updates are paused while all lines are resampled and reinserted, and
 				// resumed in finally only if this call paused them.
-				doEnabling							= document.DisableAllViewMans(ViewManEnableToggleFlags.ThreeD);
+				doEnabling							= document.DisableAllViewMans(ViewManEnableToggleFlags.FlagViewMan3DAllRedrawing);
 
 				PsiDetailElement owner				= PsiDetailElement.Find(objects);
 

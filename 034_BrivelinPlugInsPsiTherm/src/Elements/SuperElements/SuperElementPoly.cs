@@ -34,6 +34,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
   {
     #region Member variables
 
+    private const string S_BOUND_POLYS = "boundPolys";
+
     private BaseObject parentObj = null;
 
     private bool tempFillSchematic = false;
@@ -457,7 +459,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
             else
             {
               var light = new LineProperties((float)Math.Max(0.1f, l.Width), Color.Gray);
-              PsiDetailElement.Insert2DRep(
+              PsiDetailElement.DrawItems(
                  this, BoundPolys, viewMan, light);
               return;
             }

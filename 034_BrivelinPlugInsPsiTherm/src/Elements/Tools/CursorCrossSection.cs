@@ -10,10 +10,6 @@ using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyGUI.Base;
-using Brivelin.PlugIns.PsiTherm.Elements.FemParts;
-using Brivelin.PlugIns.PsiTherm.Elements.Settings;
-using Brivelin.PlugIns.PsiTherm.Documents;
-using Brivelin.PlugIns.PsiTherm.Documents.ModelTree;
 
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Tools

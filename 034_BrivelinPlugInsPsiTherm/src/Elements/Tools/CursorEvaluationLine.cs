@@ -73,10 +73,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 					double distBetween = vec1V2D.GetDistanceTo(vec2V2D);
 					if (distBetween > 1e-3)
 					{
-						// The matrix built from the two fixed points places the aog outline along
+						// The matrix built from the two fixed points places the scale border along
 						// the line.
 						Matrix4 matrix = new Matrix4(Matrix34.FromTwoPoints(ctToolEvaluation.Poly[0], ctToolEvaluation.Poly[1]));
-						Poly2 poly = new Poly2(ctToolEvaluation.aog);
+						Poly2 poly = new Poly2(ctToolEvaluation.smallBoarder);
 						poly.Transform(matrix);
 						for (int i = 0; i < poly.Points.Count; i++)
 						{

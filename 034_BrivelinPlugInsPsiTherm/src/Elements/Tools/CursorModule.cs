@@ -6,7 +6,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Collections;
-using Brivelin.PlugIns.PsiTherm.Elements.FemParts;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 
 
@@ -26,6 +25,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 		private bool bMirrored;
 		private Vector3 moveVector;
 		private double angle;
+		/// <summary>
+		/// Set once the place dialog changed rotation or offset.
+		/// </summary>
+		internal bool modifiedRot;
 
 		public CursorModule(Tool tool, PsiModuleSymbol baseObject, Vector3 refPoint):base(tool, baseObject, refPoint)
 		{
@@ -141,6 +144,16 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			Matrix4 matrixMirror = new Matrix4();
 			matrixMirror.InitMirrored(refPointOnPlane, plane.Normal);
 			matrix *= matrixMirror;
+		}
+		/// <summary>
+		/// The full placement of the dragged module: its matrix with its reference point moved to
+		/// the origin, then mirrored, turned and moved as the cursor shows it.
+		/// </summary>
+		internal Matrix4 ModuleTransformToCenter(ToolModule ctToolModule)
+		{
+			Matrix4 transform = new Matrix4(((BaseObject)baseObjects[0]).Transformation.Matrix);
+			transform *= Matrix4.Translation(-referencePoint);
+			return transform * GetMirrorMatrix(ctToolModule);
 		}
 		internal Vector3 Move
 		{

@@ -7,11 +7,8 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm.Resources;
-using Brivelin.PlugIns.PsiTherm.Documents;
-using Brivelin.PlugIns.PsiTherm.Elements.Settings;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
 using Torvolio.CyCore.Collections;
-using Brivelin.PlugIns.PsiTherm.Elements.DataProcessing;
 using Brivelin.PlugIns.PsiTherm.Elements.Tools;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
@@ -172,7 +169,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			// them, so nested calls leave an outer disable in place.
 			bool flag = this.document.DisableAllViewMans(ViewManEnableToggleFlags.Elements);
 			BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-			foreach (IBaseObject baseObject in objects)
+			foreach (BaseObject baseObject in objects)
 			{
 				if (this.isHighlightedObjs.Contains(baseObject))
 				{

@@ -59,7 +59,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 
                 dlg.StartPosition = FormStartPosition.Manual;
 
-                dlg.Angle = angle;
+                dlg.Angle = Angle;
                 dlg.Dx = cursMod.Move.x;
                 dlg.Dy = cursMod.Move.y;
                 Point ptGlob = this.CurrentViewMap.ViewForm.PointToScreen(
@@ -90,9 +90,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                     Vector3 move = point + ToggleOffset;
                     // Near-zero moves are skipped to avoid a needless transformation.
                     if (move.LengthSquared > 1e-10)
-                        obj.Move(move);
-                    if (!Util.NearZero(angle))
-                        obj.Rotate(obj.Transformation.Matrix.Origin,Vector3.unitZ ,angle);
+                        obj.Move(move, false);
+                    if (!Util.NearZero(Angle))
+                        obj.Rotate(obj.Transformation.Matrix.Origin,Vector3.unitZ ,Angle, false);
                 }
                 #endregion
 
@@ -112,7 +112,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 if (psiD != null)
                 {
                     psiD.AddReferenceToSuperelement(obj);
-                    psiD.ZL(null);
+                    psiD.InitFromData(null);
                     // Re-inserting refreshes the view managers after the detail element changed
                     // the object.
                     this.document.ViewManRemove(obj,false);

@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyCore.UndoRedo;
 using Brivelin.PlugIns.PsiTherm.Forms;
-using Brivelin.PlugIns.PsiTherm.Symbols;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.PrilaZo;
@@ -349,7 +348,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             {
                 while (enumer.MoveNext())
                 {
-                    BaseObject obj = enumer.Current;
+                    BaseObject obj = (BaseObject)enumer.Current;
                     if (!snapTypes.Contains(obj.GetType()))
                         continue;
 

@@ -1,6 +1,5 @@
 using System;
 using Torvolio.CyCore;
-using Brivelin.PlugIns.PsiTherm.Symbols;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 {

@@ -1,0 +1,24 @@
+namespace A {
+    /// <summary>
+    /// Profile point: a cell of a U-value section, by column and row.
+    /// </summary>
+    internal class PR {
+        /// <summary>
+        /// Holds the column.
+        /// </summary>
+        public int Column;
+
+        /// <summary>
+        /// Holds the row.
+        /// </summary>
+        public int Row;
+
+        /// <summary>
+        /// Constructor.
+        /// </summary>
+        public PR(int column, int row) {
+            Column = column;
+            Row = row;
+        }
+    }
+}
