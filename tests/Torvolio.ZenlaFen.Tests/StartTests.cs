@@ -74,7 +74,14 @@ namespace Torvolio.ZenlaFen.Tests
             CyApp.Initialize();
             Torvolio.PrilaZo.Update.UpdateManager.Initialize();
             SplashScreen.ShowSplashScreen();
-            // The runner's folder is not the program's: the plug-ins of the program's folder are collected.
+            // The runner's folder is not the program's: the plug-ins of the program's folder are collected, and the
+            // libraries they name are found there, as the program finds them beside its exe.
+            string programFolder = Path.Combine(Path.GetDirectoryName(typeof(StartTests).Assembly.Location), "..", "..");
+            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
+            {
+                string file = Path.Combine(programFolder, new System.Reflection.AssemblyName(args.Name).Name + ".dll");
+                return File.Exists(file) ? System.Reflection.Assembly.LoadFrom(file) : null;
+            };
             CyApp.PlugInHost.CollectPlugIns(Path.Combine(Path.GetDirectoryName(typeof(StartTests).Assembly.Location), "..", "..", "PlugIns"));
             CyApp.RegisterCoreBaseObjectTypes();
             CyApp.RegisterCoreBaseProperties();
@@ -124,6 +131,8 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.True(view.Visible);
                 Assert.Same(CyApp.ActiveDocument, view.Document);
                 Assert.NotNull(view.ViewMap);
+                // The first kind is the thermal bridge plug-in's: the new view's foil holds its detail.
+                Assert.Contains(view.ViewMap.ViewFoil.BaseObjectList.Cast<object>(), o => o.GetType().Name == "PsiDetailElement");
 
                 // Plug-ins that initialize put their categories in the window; a category shows its tools.
                 UltraToolbar categories = toolbars.Toolbars["PlugIn"];
