@@ -29,13 +29,13 @@ Partial Public Class Form_Waermebruecke_bauen
             '3. Rechenart zuweisen
 
             '4. Bauteile mit Materialien und Randbedingungen belegen
-            Dim Mat_ETstrich As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            Dim Mat_Stahlbeton As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Mat_Daemmung As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Mat_Putz As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim Mat_Daemmung_Sturz As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
-            Dim Mat_Mauerwerk_YTONG_WM As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim Mat_Rollladenkasten As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim Mat_ETstrich As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim Mat_Stahlbeton As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Mat_Daemmung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Mat_Putz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim Mat_Daemmung_Sturz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim Mat_Mauerwerk_YTONG_WM As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim Mat_Rollladenkasten As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
 
             'Estrich
             Dim Area1 As New Geo2D.Poly2
@@ -45,7 +45,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(9))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatArea(Area1, Mat_ETstrich, False, eMeshDensity.coarse, False)
+            TmpPsiDetail.CreateHeatArea(Area1, Mat_ETstrich, False, eMeshDensity.gross, False)
 
             'Stahlbeton-MIW
             Dim Area2 As New Geo2D.Poly2
@@ -55,7 +55,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(8))
                 .AddPoint(Punkt(5))
             End With
-            TmpPsiDetail.CreateHeatArea(Area2, Mat_Stahlbeton, False, eMeshDensity.dense, False)
+            TmpPsiDetail.CreateHeatArea(Area2, Mat_Stahlbeton, False, eMeshDensity.tenuous, False)
 
             'Dämmung-MIW
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(1), Punkt(2), Punkt(5))
@@ -68,7 +68,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(4))
                 .AddPoint(Punkt(9))
             End With
-            TmpPsiDetail.CreateHeatArea(Area3, Mat_Daemmung, False, eMeshDensity.coarse, False)
+            TmpPsiDetail.CreateHeatArea(Area3, Mat_Daemmung, False, eMeshDensity.gross, False)
 
             'Dämmung-MAW
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(8), Punkt(4), Punkt(10))
@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(52))
                 .AddPoint(Punkt(53))
             End With
-            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.normal, False)
+            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.middle, False)
 
 
             'Dämung Fensterbank
@@ -93,7 +93,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(22))
                 .AddPoint(Punkt(23))
             End With
-            TmpPsiDetail.CreateHeatArea(Area6, Mat_Mauerwerk_YTONG_WM, False, eMeshDensity.normal, False)
+            TmpPsiDetail.CreateHeatArea(Area6, Mat_Mauerwerk_YTONG_WM, False, eMeshDensity.middle, False)
 
 
             'RB-Bereich außen1
@@ -104,7 +104,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(32))
                 .AddPoint(Punkt(33))
             End With
-            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.dense, False)
+            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.tenuous, False)
 
             'Dämmung Sturzbereich
             Dim Area8 As New Geo2D.Poly2
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(62))
                 .AddPoint(Punkt(63))
             End With
-            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_Sturz, False, eMeshDensity.coarse, False)
+            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_Sturz, False, eMeshDensity.gross, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(60), Punkt(61), Punkt(63))
 
             'Dämmung Sturzbereich zu 7
@@ -125,7 +125,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(72))
                 .AddPoint(Punkt(73))
             End With
-            TmpPsiDetail.CreateHeatArea(Area9, Mat_Daemmung_Sturz, False, eMeshDensity.coarse, False)
+            TmpPsiDetail.CreateHeatArea(Area9, Mat_Daemmung_Sturz, False, eMeshDensity.gross, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(70), Punkt(73), Punkt(71))
 
             '5. Randbedingungen festlegen  
@@ -137,28 +137,28 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(31))
                 .AddPoint(Punkt(32))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.StreetFrontBezug, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.outside, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             'Adiabat-Fenster
             Dim R2_Rand As New Geo2D.Poly2
             With R2_Rand
                 .AddPoint(Punkt(23))
                 .AddPoint(Punkt(1))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'Adiabat- Boden
             Dim R3_Rand As New Geo2D.Poly2
             With R3_Rand
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
             'RB 4-Erdreich
             Dim B4_strich_R4_Rand As New Geo2D.Poly2
             With B4_strich_R4_Rand
                 .AddPoint(Punkt(72))
                 .AddPoint(Punkt(63))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Ground, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.earth, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             '6. U-Wert-Kennzeichnung und Vorgabewert festlegen
             Call TmpPsiDetail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1)
@@ -167,9 +167,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Rechenart festlegen
             Select Case Art_Berechnung
                 Case 0, 1
-                    TmpPsiDetail.CalculationType = eCalculationType.Temperature
+                    TmpPsiDetail.CalculationType = eCalculationType.psiValue
                 Case 2
-                    TmpPsiDetail.CalculationType = eCalculationType.LinearMode
+                    TmpPsiDetail.CalculationType = eCalculationType.fRSI
             End Select
 
             'Bemaßungen einfügen
@@ -216,7 +216,7 @@ Partial Public Class Form_Waermebruecke_bauen
     ''' </summary>
     Private Sub Detail_102005_Setzen()
         Dim Anzahl_Belegung As Integer
-        Dim Mat(10) As CyAEC.Materials.IAECMaterial
+        Dim Mat(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Call Berechungsart_Setzen(2, False, False, False, True, False, False)
         Anzahl_Belegung = 6
@@ -225,12 +225,12 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' Each default is looked up by the name held in the Material_ fields. Slot i seeds
         ' selector i, and only slots 1 to Anzahl_Belegung are passed on.
-        Mat(1) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
-        Mat(2) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Mat(3) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
-        Mat(4) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Mat(5) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
-        Mat(6) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Mat(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
+        Mat(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Mat(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
+        Mat(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Mat(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
+        Mat(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
 
 
         For i As Integer = 1 To Anzahl_Belegung
@@ -250,7 +250,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_102005_Vorschau()
         ' Image.FromFile keeps the PNG file open while the image lives and throws if it is missing
         ' from the plug-in folder under the application directory.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath + "\Plugins\C1Assistent\Bild_102005.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath + "\PlugIns\C1Assistent\Bild_102005.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     Private Sub Detail_102005_Abmessungen()
 
@@ -414,14 +414,14 @@ Partial Public Class Form_Waermebruecke_bauen
             '3. Rechenart zuweisen
 
             '4. Bauteile mit Materialien und Randbedingungen belegen
-            Dim Mat_Ausgleichsestrich As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            Dim Mat_Daemmung As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Mat_d_Stahlbeton As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Mat_Putz As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim Mat_Daemmung_F As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
-            Dim Mat_Beton As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim Mat_Rollladenkasten As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
-            Dim Mat_Auswahl As CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim Mat_Ausgleichsestrich As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim Mat_Daemmung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Mat_d_Stahlbeton As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Mat_Putz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim Mat_Daemmung_F As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim Mat_Beton As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim Mat_Rollladenkasten As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim Mat_Auswahl As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
 
             'Estrich
             Dim Area1 As New Geo2D.Poly2
@@ -431,7 +431,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(9))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatArea(Area1, Mat_Ausgleichsestrich, False, eMeshDensity.coarse, False)
+            TmpPsiDetail.CreateHeatArea(Area1, Mat_Ausgleichsestrich, False, eMeshDensity.gross, False)
 
             'Dämmung
             Dim Area2 As New Geo2D.Poly2
@@ -441,7 +441,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(8))
                 .AddPoint(Punkt(5))
             End With
-            TmpPsiDetail.CreateHeatArea(Area2, Mat_Daemmung, False, eMeshDensity.dense, False)
+            TmpPsiDetail.CreateHeatArea(Area2, Mat_Daemmung, False, eMeshDensity.tenuous, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
             'Stahlbeton
@@ -452,7 +452,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(4))
                 .AddPoint(Punkt(9))
             End With
-            TmpPsiDetail.CreateHeatArea(Area3, Mat_d_Stahlbeton, False, eMeshDensity.coarse, False)
+            TmpPsiDetail.CreateHeatArea(Area3, Mat_d_Stahlbeton, False, eMeshDensity.gross, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(8), Punkt(4), Punkt(10))
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -466,7 +466,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(55))
                 .AddPoint(Punkt(56))
             End With
-            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.normal, False)
+            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.middle, False)
 
             'RAdialdämmung
             Dim Area5 As New Geo2D.Poly2
@@ -479,7 +479,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(59))
                 .AddPoint(Punkt(60))
             End With
-            TmpPsiDetail.CreateHeatArea(Area5, Mat_Auswahl, True, eMeshDensity.normal, False)
+            TmpPsiDetail.CreateHeatArea(Area5, Mat_Auswahl, True, eMeshDensity.middle, False)
 
             Dim Area6 As New Geo2D.Poly2
             With Area6
@@ -488,7 +488,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(22))
                 .AddPoint(Punkt(23))
             End With
-            TmpPsiDetail.CreateHeatArea(Area6, Mat_Beton, False, eMeshDensity.normal, False)
+            TmpPsiDetail.CreateHeatArea(Area6, Mat_Beton, False, eMeshDensity.middle, False)
 
             'RB-Bereich außen
             Dim Area7 As New Geo2D.Poly2
@@ -498,7 +498,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(32))
                 .AddPoint(Punkt(33))
             End With
-            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.dense, False)
+            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.tenuous, False)
 
             'Dämmung Sturzbereich
             Dim Area8 As New Geo2D.Poly2
@@ -508,7 +508,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(72))
                 .AddPoint(Punkt(73))
             End With
-            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_F, False, eMeshDensity.coarse, False)
+            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_F, False, eMeshDensity.gross, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(70), Punkt(73), Punkt(71))
 
             '5. Randbedingungen festlegen  
@@ -524,7 +524,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(31))
                 .AddPoint(Punkt(32))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.StreetFrontBezug, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.outside, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Adiabat-Fenster
             Dim R2_Rand As New Geo2D.Poly2
@@ -532,7 +532,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(23))
                 .AddPoint(Punkt(1))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Adiabat- Boden
             Dim R3_Rand As New Geo2D.Poly2
@@ -540,7 +540,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             'RB 4-Erdreich
             Dim B4_strich_R4_Rand As New Geo2D.Poly2
@@ -552,7 +552,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(51))
                 .AddPoint(Punkt(50))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Ground, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.earth, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             '6. U-Wert-Kennzeichnung und Vorgabewert festlegen
             Call TmpPsiDetail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1)
@@ -561,9 +561,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Rechenart festlegen
             Select Case Art_Berechnung
                 Case 0, 1
-                    TmpPsiDetail.CalculationType = eCalculationType.Temperature
+                    TmpPsiDetail.CalculationType = eCalculationType.psiValue
                 Case 2
-                    TmpPsiDetail.CalculationType = eCalculationType.LinearMode
+                    TmpPsiDetail.CalculationType = eCalculationType.fRSI
             End Select
 
             'Bemaßungen einfügen

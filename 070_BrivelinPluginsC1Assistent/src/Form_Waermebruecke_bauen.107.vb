@@ -144,15 +144,15 @@ Partial Public Class Form_Waermebruecke_bauen
                 Exit Sub
             End If
             'Materialinfos einlesen
-            Dim Material_beheizt As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            Dim Material_Stein_1 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Material_Stein_2 As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim Material_Stein_3 As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
-            Dim Material_Daemmung As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim Material_Putz As CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
-            Dim Material_unbeheizt As CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
-            Dim Mo1 As CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(2).AecMaterial
-            Dim Mo2 As CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
+            Dim Material_beheizt As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim Material_Stein_1 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Material_Stein_2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim Material_Stein_3 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim Material_Daemmung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim Material_Putz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim Material_unbeheizt As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
+            Dim Mo1 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(2).AecMaterial
+            Dim Mo2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
             'inneres Mauerwerk
             Dim mauerWerk1 As New CyMath.Geo2D.Poly2
             mauerWerk1.AddPoint(Punkt(1))
@@ -161,35 +161,35 @@ Partial Public Class Form_Waermebruecke_bauen
             mauerWerk1.AddPoint(Punkt(4))
             mauerWerk1.AddPoint(Punkt(5))
             mauerWerk1.AddPoint(Punkt(6))
-            psiDetail.CreateHeatArea(mauerWerk1, Material_beheizt, False, PlugIns.PsiTherm.eMeshDensity.Standard, False)
+            psiDetail.CreateHeatArea(mauerWerk1, Material_beheizt, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
             'Verstärkung
             Dim Wand_2 As New CyMath.Geo2D.Poly2
             Wand_2.AddPoint(Punkt(10))
             Wand_2.AddPoint(Punkt(11))
             Wand_2.AddPoint(Punkt(12))
             Wand_2.AddPoint(Punkt(13))
-            psiDetail.CreateHeatArea(Wand_2, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
+            psiDetail.CreateHeatArea(Wand_2, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
             'Sturz
             Dim Draufsicht_Sturz As New CyMath.Geo2D.Poly2
             Draufsicht_Sturz.AddPoint(Punkt(40))
             Draufsicht_Sturz.AddPoint(Punkt(41))
             Draufsicht_Sturz.AddPoint(Punkt(42))
             Draufsicht_Sturz.AddPoint(Punkt(43))
-            psiDetail.CreateHeatArea(Draufsicht_Sturz, Material_Stein_2, False, PlugIns.PsiTherm.eMeshDensity.Standard, False)
+            psiDetail.CreateHeatArea(Draufsicht_Sturz, Material_Stein_2, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
             'Restauflager
             Dim Ansicht_Auflager As New CyMath.Geo2D.Poly2
             Ansicht_Auflager.AddPoint(Punkt(20))
             Ansicht_Auflager.AddPoint(Punkt(21))
             Ansicht_Auflager.AddPoint(Punkt(22))
             Ansicht_Auflager.AddPoint(Punkt(23))
-            psiDetail.CreateHeatArea(Ansicht_Auflager, Material_Stein_3, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
+            psiDetail.CreateHeatArea(Ansicht_Auflager, Material_Stein_3, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
             'Dämmung
             Dim Ansicht_Daemmung As New CyMath.Geo2D.Poly2
             Ansicht_Daemmung.AddPoint(Punkt(60))
             Ansicht_Daemmung.AddPoint(Punkt(61))
             Ansicht_Daemmung.AddPoint(Punkt(62))
             Ansicht_Daemmung.AddPoint(Punkt(63))
-            psiDetail.CreateHeatArea(Ansicht_Daemmung, Material_Daemmung, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
+            psiDetail.CreateHeatArea(Ansicht_Daemmung, Material_Daemmung, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
             Daemmung_einfuegen(psiDetail, Punkt(61), Punkt(60), Punkt(62), Punkt(63))
             'Ansicht_innere_Verstärkung
             Dim Ansicht_innere_Verstaerkung As New CyMath.Geo2D.Poly2
@@ -197,21 +197,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Ansicht_innere_Verstaerkung.AddPoint(Punkt(81))
             Ansicht_innere_Verstaerkung.AddPoint(Punkt(82))
             Ansicht_innere_Verstaerkung.AddPoint(Punkt(83))
-            psiDetail.CreateHeatArea(Ansicht_innere_Verstaerkung, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(Ansicht_innere_Verstaerkung, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
             'Ansicht_innerer_Putz
             Dim Ansicht_innerer_Putz As New CyMath.Geo2D.Poly2
             Ansicht_innerer_Putz.AddPoint(Punkt(90))
             Ansicht_innerer_Putz.AddPoint(Punkt(91))
             Ansicht_innerer_Putz.AddPoint(Punkt(92))
             Ansicht_innerer_Putz.AddPoint(Punkt(93))
-            psiDetail.CreateHeatArea(Ansicht_innerer_Putz, Mo2, False, PlugIns.PsiTherm.eMeshDensity.Standard, False)
+            psiDetail.CreateHeatArea(Ansicht_innerer_Putz, Mo2, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
             Daemmung_einfuegen(psiDetail, Punkt(90), Punkt(91), Punkt(93), Punkt(92))
             'Beschnitt
             Dim Ansicht_Beschnitt As New CyMath.Geo2D.Poly2
             Ansicht_Beschnitt.AddPoint(Punkt(50))
             Ansicht_Beschnitt.AddPoint(Punkt(51))
             Ansicht_Beschnitt.AddPoint(Punkt(52))
-            psiDetail.CreateHeatArea(Ansicht_Beschnitt, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(Ansicht_Beschnitt, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
             'Ansicht_Putz
             Dim Ansicht_Putz As New CyMath.Geo2D.Poly2
             Ansicht_Putz.AddPoint(Punkt(70))
@@ -219,7 +219,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ansicht_Putz.AddPoint(Punkt(72))
             Ansicht_Putz.AddPoint(Punkt(73))
             Ansicht_Putz.AddPoint(Punkt(74))
-            psiDetail.CreateHeatArea(Ansicht_Putz, Material_unbeheizt, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(Ansicht_Putz, Material_unbeheizt, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
             'Verweis auf nächsten unit
             Dim Außen_Unit_1 As New CyMath.Geo2D.Poly2
             Außen_Unit_1.AddPoint(Punkt(42))
@@ -228,26 +228,26 @@ Partial Public Class Form_Waermebruecke_bauen
             ' the edges 1-6 and 2-1 at the origin. Each takes its own colour, text and values from
             ' the matching RB_ fields.
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.AussenVerweis, Außen_Unit_1,
+                PlugIns.PsiTherm.BoundaryType.outside, Außen_Unit_1,
                 RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             Dim Außen_Unit_2 As New CyMath.Geo2D.Poly2
             Außen_Unit_2.AddPoint(Punkt(62))
             Außen_Unit_2.AddPoint(Punkt(43))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.AussenVerweis, Außen_Unit_2,
+                PlugIns.PsiTherm.BoundaryType.outside, Außen_Unit_2,
                 RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             'Verweis auf vorherigen unit
             Dim Innen_Unit_1 As New CyMath.Geo2D.Poly2
             Innen_Unit_1.AddPoint(Punkt(1))
             Innen_Unit_1.AddPoint(Punkt(6))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.InnenVerweis, Innen_Unit_1,
+                PlugIns.PsiTherm.BoundaryType.inside, Innen_Unit_1,
                 RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             Dim Innen_Unit_2 As New CyMath.Geo2D.Poly2
             Innen_Unit_2.AddPoint(Punkt(2))
             Innen_Unit_2.AddPoint(Punkt(1))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.InnenVerweis, Innen_Unit_2,
+                PlugIns.PsiTherm.BoundaryType.inside, Innen_Unit_2,
                 RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'U-Wert-Wärmeflussabschnitt
             Dim Wirkungslaenge_Schnitt1_Anfang As CyMath.Vector2 = Punkt(200)
@@ -259,9 +259,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechungsart
             Select Case Berechnungsart
                 Case 0, 1
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.TwoDimensional
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
                 Case 2
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.ThreeDimensional
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
             End Select
             'Vermassung
             If Berechnungsart = 0 Or Berechnungsart = 1 Then
@@ -302,17 +302,17 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Anzahl_Anzueigende_Materialauswahlbuttons As Integer
             ' Index 0 stays unused. Entries 1 to 6 map onto selectors 1 to 6, and plaster appears
             ' at both 1 and 4.
-            Dim Material(10) As CyAEC.Materials.IAECMaterial
+            Dim Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
             Berechungsart_Setzen(1, True, False, False, False, False, False, 20, 10, 45)
             Anzahl_Anzueigende_Materialauswahlbuttons = 6
             Materialauswahl_aktivieren(Anzahl_Anzueigende_Materialauswahlbuttons)
             Materialdicke_aktivieren(Anzahl_Anzueigende_Materialauswahlbuttons)
-            Material(1) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-            Material(2) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
-            Material(3) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
-            Material(4) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-            Material(5) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Dach_YTONG)
-            Material(6) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_DAA)
+            Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+            Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
+            Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
+            Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+            Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Dach_YTONG)
+            Material(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_DAA)
             ' Auswahl_Material must have an entry at index 6 for this loop.
             For i As Integer = 1 To Anzahl_Anzueigende_Materialauswahlbuttons
                 Auswahl_Material(i).InitMaterialSelector(Material(i))
@@ -335,7 +335,7 @@ Partial Public Class Form_Waermebruecke_bauen
     ''' image is in use.
     ''' </summary>
     Private Sub Detail_108011_Vorschau()
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_108011.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_108011.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
 
     ''' <summary>

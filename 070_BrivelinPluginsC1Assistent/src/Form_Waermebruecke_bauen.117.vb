@@ -30,22 +30,22 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
 
             ' Materialien definieren
-            Dim AECMaterial_DD_Putz As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            Dim AECMaterial_DD_Mauerwerk_01 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim AECMaterial_DD_Putz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim AECMaterial_DD_Mauerwerk_01 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             ' Both masonry materials come from selector 2, so the areas built with them always
             ' share one material.
-            Dim AECMaterial_DD_Mauerwerk_02 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim AECMaterial_DD_Hinterfuellung As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim AECMaterial_DD_Stahlbeton As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
-            Dim AECMaterial_DD_Waermedaemmung As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim Aecmaterial_DD_Randfuge As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
-            Dim AECMaterial_DD_Luftschicht As CyAEC.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
-            Dim AECMaterial_DD_Fussboden As CyAEC.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
-            Dim AECMaterial_DD_Raum_unsichtbar_Innen_Aussen As CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim AECMaterial_DD_Mauerwerk_02 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim AECMaterial_DD_Hinterfuellung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim AECMaterial_DD_Stahlbeton As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim AECMaterial_DD_Waermedaemmung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim Aecmaterial_DD_Randfuge As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim AECMaterial_DD_Luftschicht As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
+            Dim AECMaterial_DD_Fussboden As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
+            Dim AECMaterial_DD_Raum_unsichtbar_Innen_Aussen As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
 
-            Dim AECMaterial_DD_Raum_unsichtbar As CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
+            Dim AECMaterial_DD_Raum_unsichtbar As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
             ' Both invisible materials come from index 3 of the invisible selectors.
-            Dim AECMaterial_DD_Raum_unsichtbar_Innen As CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
+            Dim AECMaterial_DD_Raum_unsichtbar_Innen As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(3).AecMaterial
 
             ' Material definieren Mauerwerk
             ' Waermefluss-Flaeche hinzufuegen
@@ -54,14 +54,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_01.AddPoint(Punkt(6))
             PolyMauerwerk_01.AddPoint(Punkt(9))
             PolyMauerwerk_01.AddPoint(Punkt(3))
-            psiDetail.CreateHeatArea(PolyMauerwerk_01, AECMaterial_DD_Putz, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_01, AECMaterial_DD_Putz, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
 
             Dim PolyMauerwerk_02 As New CyMath.Geo2D.Poly2
             PolyMauerwerk_02.AddPoint(Punkt(1))
             PolyMauerwerk_02.AddPoint(Punkt(2))
             PolyMauerwerk_02.AddPoint(Punkt(8))
             PolyMauerwerk_02.AddPoint(Punkt(5))
-            psiDetail.CreateHeatArea(PolyMauerwerk_02, AECMaterial_DD_Mauerwerk_01, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_02, AECMaterial_DD_Mauerwerk_01, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
 
             'Dämmung von Mauerwerk
             Daemmung_einfuegen(psiDetail, Punkt(1), Punkt(2), Punkt(5))
@@ -73,7 +73,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyStahlbeton.AddPoint(Punkt(8))
             PolyStahlbeton.AddPoint(Punkt(4))
             PolyStahlbeton.AddPoint(Punkt(9))
-            psiDetail.CreateHeatArea(PolyStahlbeton, AECMaterial_DD_Mauerwerk_02, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
+            psiDetail.CreateHeatArea(PolyStahlbeton, AECMaterial_DD_Mauerwerk_02, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
 
             'Dämmung von Fugenmörtel
             Daemmung_einfuegen(psiDetail, Punkt(8), Punkt(4), Punkt(10))
@@ -88,7 +88,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polystahlbeton_oben.AddPoint(Punkt(23))
             Polystahlbeton_oben.AddPoint(Punkt(24))
             Polystahlbeton_oben.AddPoint(Punkt(25))
-            psiDetail.CreateHeatArea(Polystahlbeton_oben, AECMaterial_DD_Hinterfuellung, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(Polystahlbeton_oben, AECMaterial_DD_Hinterfuellung, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
 
             ' Waermefluss-Flaeche hinzufügen
             ' Polygon für das Mauerwerk (Vermauerungsverband) erzeugen
@@ -97,7 +97,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_unten_01.AddPoint(Punkt(37))
             PolyMauerwerk_unten_01.AddPoint(Punkt(38))
             PolyMauerwerk_unten_01.AddPoint(Punkt(35))
-            psiDetail.CreateHeatArea(PolyMauerwerk_unten_01, AECMaterial_DD_Stahlbeton, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_unten_01, AECMaterial_DD_Stahlbeton, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
 
             ' Mauerwerk (Stein)
             Dim PolyMauerwerk_unten_00 As New CyMath.Geo2D.Poly2
@@ -105,7 +105,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_unten_00.AddPoint(Punkt(41))
             PolyMauerwerk_unten_00.AddPoint(Punkt(42))
             PolyMauerwerk_unten_00.AddPoint(Punkt(43))
-            psiDetail.CreateHeatArea(PolyMauerwerk_unten_00, AECMaterial_DD_Waermedaemmung, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_unten_00, AECMaterial_DD_Waermedaemmung, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
 
             ' Mauerwerk
             Dim PolyMauerwerk_Putz As New CyMath.Geo2D.Poly2
@@ -113,7 +113,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_Putz.AddPoint(Punkt(55))
             PolyMauerwerk_Putz.AddPoint(Punkt(53))
             PolyMauerwerk_Putz.AddPoint(Punkt(50))
-            psiDetail.CreateHeatArea(PolyMauerwerk_Putz, AECMaterial_DD_Raum_unsichtbar_Innen, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_Putz, AECMaterial_DD_Raum_unsichtbar_Innen, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
 
             'Dämmung oberen Fensterbrett
             Daemmung_einfuegen(psiDetail, Punkt(54), Punkt(50), Punkt(55), Punkt(53))
@@ -124,7 +124,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_Polystyrol.AddPoint(Punkt(55))
             PolyMauerwerk_Polystyrol.AddPoint(Punkt(52))
             PolyMauerwerk_Polystyrol.AddPoint(Punkt(51))
-            psiDetail.CreateHeatArea(PolyMauerwerk_Polystyrol, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_Polystyrol, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
 
             'Dämmung unteren Fensterbrett
             Daemmung_einfuegen(psiDetail, Punkt(54), Punkt(51), Punkt(55), Punkt(52))
@@ -135,7 +135,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_unten_02.AddPoint(Punkt(67))
             PolyMauerwerk_unten_02.AddPoint(Punkt(68))
             PolyMauerwerk_unten_02.AddPoint(Punkt(65))
-            psiDetail.CreateHeatArea(PolyMauerwerk_unten_02, AECMaterial_DD_Luftschicht, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_unten_02, AECMaterial_DD_Luftschicht, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
 
             ' oberes Fensterbrett
             Dim PolyFensterbrett_oben As New CyMath.Geo2D.Poly2
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyFensterbrett_oben.AddPoint(Punkt(71))
             PolyFensterbrett_oben.AddPoint(Punkt(72))
             PolyFensterbrett_oben.AddPoint(Punkt(73))
-            psiDetail.CreateHeatArea(PolyFensterbrett_oben, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
+            psiDetail.CreateHeatArea(PolyFensterbrett_oben, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
 
             ' Kernpunkte für Bilaterales-Obejekt
             Daemmung_einfuegen(psiDetail, Punkt(72), Punkt(73), Punkt(71), Punkt(70))
@@ -154,19 +154,19 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRBAussen_1.AddPoint(Punkt(71))
             PolyRBAussen_1.AddPoint(Punkt(70))
             PolyRBAussen_1.AddPoint(Punkt(67))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtAussen, PolyRBAussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, PolyRBAussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Polygon fuer den Waermefluss-Rand
             Dim PolyRBInnen_1 As New CyMath.Geo2D.Poly2
             PolyRBInnen_1.AddPoint(Punkt(24))
             PolyRBInnen_1.AddPoint(Punkt(25))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, PolyRBInnen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' Polygon fuer den Waermefluss-Rand
             Dim PolyRBInnen_2 As New CyMath.Geo2D.Poly2
             PolyRBInnen_2.AddPoint(Punkt(1))
             PolyRBInnen_2.AddPoint(Punkt(3))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, PolyRBInnen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Neu 15.06.2012
             ' Polygon fuer den Waermefluss-Rand
@@ -175,7 +175,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' changing those values changes both edges.
             PolyRBInnen_3.AddPoint(Punkt(1))
             PolyRBInnen_3.AddPoint(Punkt(37))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, PolyRBInnen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Berechnungsart festlegen
             ' 0= kurz mit Uebergangswiderstaenden
@@ -206,9 +206,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
 
                 Case 2
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.tct_LongDetailed
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
                 Case 0, 1
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.tct_ShortWithTwoUValue3D
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
 
             End Select
 
@@ -274,7 +274,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
     Private Sub Detail_109014_Setzen()
         ' Material zuweisen
-        Dim AECMaterial_IW_Stuerze(10) As CyAEC.Materials.IAECMaterial
+        Dim AECMaterial_IW_Stuerze(10) As Torvolio.CaltaRa.Materials.IAECMaterial
         Dim StandardMaterialien As Integer
 
         Berechungsart_Setzen(1, False, False, False, False, False, False)
@@ -288,12 +288,12 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialdicke_aktivieren(StandardMaterialien)
 
         ' Material über Materialdatenbank auswählen
-        AECMaterial_IW_Stuerze(1) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        AECMaterial_IW_Stuerze(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
         ' Entries 1 and 3 both look up the plaster material.
-        AECMaterial_IW_Stuerze(2) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
-        AECMaterial_IW_Stuerze(3) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        AECMaterial_IW_Stuerze(4) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Decke_YTONG)
-        AECMaterial_IW_Stuerze(5) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_DAA)
+        AECMaterial_IW_Stuerze(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
+        AECMaterial_IW_Stuerze(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        AECMaterial_IW_Stuerze(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Decke_YTONG)
+        AECMaterial_IW_Stuerze(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_DAA)
 
         'Standard-Material
         For i = 1 To StandardMaterialien
@@ -316,7 +316,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The path is built from the application directory, so the picture must sit under
         ' Plugins\C1Assistent there. Image.FromFile throws if the file is missing and keeps it
         ' locked while the image is in use.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_109014.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_109014.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
 
     End Sub
 

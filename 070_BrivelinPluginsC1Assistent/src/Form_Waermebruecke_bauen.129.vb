@@ -15,7 +15,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
     Private Sub Detail_116019_Setzen() 'Innendämmung Multipor, Wärmedämmverbundsystem, zweischichtige Mauerwerksgebäude   "WI" / WA
         Dim Anzahl_Materialien As Integer
-        Dim Material(10) As CyAEC.Materials.IAECMaterial
+        Dim Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Call Berechungsart_Setzen(1, False, False, False, True, False, False)
 
@@ -23,13 +23,13 @@ Partial Public Class Form_Waermebruecke_bauen
         Call Materialauswahl_aktivieren(Anzahl_Materialien)
         Call Materialdicke_aktivieren(Anzahl_Materialien)
         'Die Liste der Materialien wird neu aufgebaut:
-        Material(1) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
-        Material(2) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_Multipor_WI)
-        Material(3) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
+        Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
+        Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_Multipor_WI)
+        Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
 
-        Material(4) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_2)
-        Material(5) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Gipskarton)
-        Material(6) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Daemmung)
+        Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_2)
+        Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Gipskarton)
+        Material(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Daemmung)
 
         ' Only selectors 1 to Anzahl_Materialien are initialised here.
         For i As Integer = 1 To Anzahl_Materialien
@@ -49,7 +49,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_116019_Vorschau()
         ' The image is read from Plugins\C1Assistent below the application directory, and
         ' Image.FromFile throws when the file is missing.
-        PictureBox_Vorschau.Image = System.Drawing.Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_116019.png")
+        PictureBox_Vorschau.Image = System.Drawing.Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_116019.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     Private Sub Detail_116019_Abmessungen()
 
@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
     End Sub
     Private Sub Detail_116019_Bauen()
         Dim Berechnungsart As Integer
-        Dim Materialien(10) As CyAEC.Materials.IAECMaterial
+        Dim Materialien(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Dim Kanten_Randbedingung As Geo2D.Poly2
         Dim MaterialBereich As Geo2D.Poly2
@@ -264,14 +264,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialbereich.AddPoint(Punkt(14))
             Materialbereich.AddPoint(Punkt(24))
             Materialbereich.AddPoint(Punkt(25))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(1), False, eMeshDensity.Normal, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(1), False, eMeshDensity.middle, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(33))
             Materialbereich.AddPoint(Punkt(32))
             Materialbereich.AddPoint(Punkt(42))
             Materialbereich.AddPoint(Punkt(43))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(2), False, eMeshDensity.Coarse, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(2), False, eMeshDensity.gross, False)
 
             Call Daemmung_einfuegen(PsiThermView, Punkt(33), Punkt(43), Punkt(32), Punkt(42))
 
@@ -283,21 +283,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialbereich.AddPoint(Punkt(53))
             ' Material 5 fills four strips and material 6 fills one, all in the column from x = 0
             ' to Breite.
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(60))
             Materialbereich.AddPoint(Punkt(61))
             Materialbereich.AddPoint(Punkt(62))
             Materialbereich.AddPoint(Punkt(63))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(70))
             Materialbereich.AddPoint(Punkt(71))
             Materialbereich.AddPoint(Punkt(72))
             Materialbereich.AddPoint(Punkt(73))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(6), False, eMeshDensity.Fine, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(6), False, eMeshDensity.tenuous, False)
 
             Call Daemmung_einfuegen(PsiThermView, Punkt(70), Punkt(73), Punkt(71), Punkt(72))
 
@@ -306,28 +306,28 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialbereich.AddPoint(Punkt(81))
             Materialbereich.AddPoint(Punkt(82))
             Materialbereich.AddPoint(Punkt(83))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(90))
             Materialbereich.AddPoint(Punkt(91))
             Materialbereich.AddPoint(Punkt(92))
             Materialbereich.AddPoint(Punkt(93))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(100))
             Materialbereich.AddPoint(Punkt(101))
             Materialbereich.AddPoint(Punkt(102))
             Materialbereich.AddPoint(Punkt(103))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(4), False, eMeshDensity.Coarse, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(4), False, eMeshDensity.gross, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(110))
             Materialbereich.AddPoint(Punkt(111))
             Materialbereich.AddPoint(Punkt(112))
             Materialbereich.AddPoint(Punkt(113))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(3), False, eMeshDensity.Normal, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(3), False, eMeshDensity.middle, False)
 
             '--------------------------------------------------------------------------------------------------------
             '#################################################
@@ -340,7 +340,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kanten_Randbedingung.AddPoint(Punkt(101))
             Kanten_Randbedingung.AddPoint(Punkt(102))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeTemperature, Kanten_Randbedingung, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Kanten_Randbedingung, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Der Innenrandbedingung bis zum Abschluss einfügen
             Kanten_Randbedingung = New Geo2D.Poly2
@@ -352,14 +352,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Kanten_Randbedingung.AddPoint(Punkt(10))
             Kanten_Randbedingung.AddPoint(Punkt(50))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeBoundary, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Kanten_Randbedingung = New Geo2D.Poly2
             Kanten_Randbedingung.AddPoint(Punkt(91))
             Kanten_Randbedingung.AddPoint(Punkt(20))
             Kanten_Randbedingung.AddPoint(Punkt(25))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeBoundary, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '#################################################
             'Die Wirkunglänge, die mit den beiden Rechenräumen zusammenhängen, wird eingegeben
@@ -369,9 +369,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart
             Select Case Berechnungsart
                 Case 0, 1 'Ohne Anschlusselemente, Jahresbilanz
-                    PsiThermView.CalculationType = eCalculationType.E_Psi_Temp
+                    PsiThermView.CalculationType = eCalculationType.psiValue
                 Case 2 'Ohne Anschlusselemente, April bis Oktober
-                    PsiThermView.CalculationType = eCalculationType.E_OhneAnschlusselemente
+                    PsiThermView.CalculationType = eCalculationType.fRSI
                 Case Else
             End Select
 
@@ -413,7 +413,7 @@ Partial Public Class Form_Waermebruecke_bauen
     End Sub
     Private Sub Detail_119020_Setzen() 'Kellershalsausmauerung Mauerwerk, WDVS, Mauerwerksgebäude, Wandschlitz, Leier-Sparq Elemente
         Dim Anzahl_Materialien As Integer
-        Dim Material(10) As CyAEC.Materials.IAECMaterial
+        Dim Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Call Berechungsart_Setzen(1, False, False, False, False, False, False)
 
@@ -421,11 +421,11 @@ Partial Public Class Form_Waermebruecke_bauen
         Call Materialauswahl_aktivieren(Anzahl_Materialien)
         Call Materialdicke_aktivieren(Anzahl_Materialien)
         'Die Liste der Materialien wird neu aufgebaut:
-        Material(1) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
-        Material(2) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_2)
-        Material(3) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_Multipor_WA)
-        Material(4) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
-        Material(5) = CyAEC.AECManager.MaterialDatabase().FindMaterial(Material_Fenster)
+        Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
+        Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_2)
+        Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Mauerwerk_Multipor_WA)
+        Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Putz)
+        Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase().FindMaterial(Material_Fenster)
 
         For i As Integer = 1 To Anzahl_Materialien
             Call Auswahl_Material(i).InitMaterialSelector(Material(i))
@@ -442,7 +442,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Call Vorlage_Vorschau(119020)
     End Sub
     Private Sub Detail_119020_Vorschau()
-        PictureBox_Vorschau.Image = System.Drawing.Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_119020.png")
+        PictureBox_Vorschau.Image = System.Drawing.Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_119020.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     Private Sub Detail_119020_Abmessungen()
 

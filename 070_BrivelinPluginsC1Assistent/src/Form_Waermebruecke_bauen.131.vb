@@ -275,7 +275,7 @@ Partial Public Class Form_Waermebruecke_bauen
             meshellipticBridge.AddPoint(Punkt(4))
             meshellipticBridge.AddPoint(Punkt(5))
 
-            iDetail.CreateHeatArea(meshellipticBridge, Estrich_Verbund, False, eMeshDensity.Coarse, False)
+            iDetail.CreateHeatArea(meshellipticBridge, Estrich_Verbund, False, eMeshDensity.gross, False)
 
 
             ' ' Mauerwerk
@@ -286,7 +286,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement.AddPoint(Punkt(12))
             Fuellelement.AddPoint(Punkt(13))
 
-            iDetail.CreateHeatArea(Fuellelement, Ziegel, False, eMeshDensity.Dense, False)
+            iDetail.CreateHeatArea(Fuellelement, Ziegel, False, eMeshDensity.tenuous, False)
 
 
             Dim Fuellelement2 As New Poly2
@@ -296,7 +296,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement2.AddPoint(Punkt(22))
             Fuellelement2.AddPoint(Punkt(23))
 
-            iDetail.CreateHeatArea(Fuellelement2, Estrich, False, eMeshDensity.Dense, False)
+            iDetail.CreateHeatArea(Fuellelement2, Estrich, False, eMeshDensity.tenuous, False)
 
             Daemmung_einfuegen(iDetail, Punkt(23), Punkt(20), Punkt(22))
 
@@ -310,7 +310,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement3.AddPoint(Punkt(32))
             Fuellelement3.AddPoint(Punkt(33))
 
-            iDetail.CreateHeatArea(Fuellelement3, Aufbeton, False, eMeshDensity.Coarse, False)
+            iDetail.CreateHeatArea(Fuellelement3, Aufbeton, False, eMeshDensity.gross, False)
 
             'Erdreich - Materialfeld links
             Dim U_Wert As New Poly2
@@ -319,7 +319,7 @@ Partial Public Class Form_Waermebruecke_bauen
             U_Wert.AddPoint(Punkt(52))
             U_Wert.AddPoint(Punkt(53))
 
-            iDetail.CreateHeatArea(U_Wert, Estrich_vor_IW, False, eMeshDensity.Dense, False)
+            iDetail.CreateHeatArea(U_Wert, Estrich_vor_IW, False, eMeshDensity.tenuous, False)
 
 
             'Verbund
@@ -331,7 +331,7 @@ Partial Public Class Form_Waermebruecke_bauen
             mesh_elliBridge1.AddPoint(Punkt(62))
             mesh_elliBridge1.AddPoint(Punkt(63))
 
-            iDetail.CreateHeatArea(mesh_elliBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.Medium, False)
+            iDetail.CreateHeatArea(mesh_elliBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.middle, False)
 
             Daemmung_einfuegen(iDetail, Punkt(60), Punkt(63), Punkt(61), Punkt(62))
 
@@ -345,7 +345,7 @@ Partial Public Class Form_Waermebruecke_bauen
             mesh_elliBridge2.AddPoint(Punkt(67))
             mesh_elliBridge2.AddPoint(Punkt(68))
 
-            iDetail.CreateHeatArea(mesh_elliBridge2, Ziegel, False, eMeshDensity.Medium, False)
+            iDetail.CreateHeatArea(mesh_elliBridge2, Ziegel, False, eMeshDensity.middle, False)
 
             ' Erdreich
             Dim Erdreich As New Poly2
@@ -355,7 +355,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Erdreich.AddPoint(Punkt(72))
             Erdreich.AddPoint(Punkt(73))
 
-            iDetail.CreateHeatArea(Erdreich, Aufbeton_vor_IW, False, eMeshDensity.Dense, False)
+            iDetail.CreateHeatArea(Erdreich, Aufbeton_vor_IW, False, eMeshDensity.tenuous, False)
 
             Daemmung_einfuegen(iDetail, Punkt(71), Punkt(70), Punkt(72), Punkt(73))
 
@@ -368,7 +368,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellverbund.AddPoint(Punkt(82))
             Fuellverbund.AddPoint(Punkt(83))
 
-            iDetail.CreateHeatArea(Fuellverbund, Ziegel, False, eMeshDensity.Medium, False)
+            iDetail.CreateHeatArea(Fuellverbund, Ziegel, False, eMeshDensity.middle, False)
 
             'Aufbeton_vor_IW 85-88
 
@@ -379,7 +379,7 @@ Partial Public Class Form_Waermebruecke_bauen
             mesh_ellipticBridge1.AddPoint(Punkt(87))
             mesh_ellipticBridge1.AddPoint(Punkt(88))
 
-            iDetail.CreateHeatArea(mesh_ellipticBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.Medium, False)
+            iDetail.CreateHeatArea(mesh_ellipticBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.middle, False)
 
             Daemmung_einfuegen(iDetail, Punkt(85), Punkt(88), Punkt(86), Punkt(87))
 
@@ -392,7 +392,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement4.AddPoint(Punkt(92))
             Fuellelement4.AddPoint(Punkt(93))
 
-            iDetail.CreateHeatArea(Fuellelement4, Estrich_vor_IW_U, False, eMeshDensity.Coarse, False)
+            iDetail.CreateHeatArea(Fuellelement4, Estrich_vor_IW_U, False, eMeshDensity.gross, False)
 
             'Randbedingungen
 
@@ -408,7 +408,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ausenluft1.AddPoint(Punkt(30))
             Ausenluft1.AddPoint(Punkt(92))
 
-            iDetail.CreateHeatBoundary(BoundaryType.ExternalAir, Ausenluft1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.outside, Ausenluft1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Außenluft rechts
 
@@ -419,7 +419,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ausenluft2.AddPoint(Punkt(72))
             Ausenluft2.AddPoint(Punkt(73))
 
-            iDetail.CreateHeatBoundary(BoundaryType.ExternalAir, Ausenluft2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.outside, Ausenluft2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'Innenluft oben
 
@@ -430,7 +430,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenluft.AddPoint(Punkt(0))
             Innenluft.AddPoint(Punkt(1))
 
-            iDetail.CreateHeatBoundary(BoundaryType.Interior, Innenluft, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.inside, Innenluft, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
 
             'Innenluft unten innen
@@ -440,7 +440,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenluft1.AddPoint(Punkt(0))
             Innenluft1.AddPoint(Punkt(5))
 
-            iDetail.CreateHeatBoundary(BoundaryType.Interior, Innenluft1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.inside, Innenluft1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'U-Wert links
 
@@ -461,9 +461,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Selection value 2 gives Group, and 0 or 1 give Temperature. Any other value
                 ' leaves CalculationType as created and also skips the dimension chains below.
                 Case 2
-                    iDetail.CalculationType = eCalculationType.Group
+                    iDetail.CalculationType = eCalculationType.fRSI
                 Case 0, 1
-                    iDetail.CalculationType = eCalculationType.Temperature
+                    iDetail.CalculationType = eCalculationType.psiValue
             End Select
 
             'Maßketten
@@ -532,7 +532,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.04
                 f_Temp = -5
                 f_Rs = 0.04
-                bndType = BoundaryType.ExternalAir
+                bndType = BoundaryType.outside
             Case RBTyp.Aussenwand_Innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Außenwand (Innen)"
@@ -540,7 +540,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Bodenplatte_aussen
                 Farbe = Color.FromArgb(255, Color.DarkRed)
                 Text = "Bodenplatte (Außen)"
@@ -548,7 +548,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0
                 f_Temp = 10
                 f_Rs = 0
-                bndType = BoundaryType.Ground
+                bndType = BoundaryType.earth
             Case RBTyp.Bodenplatte_innen
                 Farbe = Color.FromArgb(255, Color.OrangeRed)
                 Text = "Bodenplatte (Innen)"
@@ -556,7 +556,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.17
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Innenwand_Bodenplatte_Aussen
                 Farbe = Color.FromArgb(255, Color.DarkRed)
                 Text = "Innenwand auf Bodenplatte (Außen)"
@@ -564,7 +564,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0
                 f_Temp = 10
                 f_Rs = 0
-                bndType = BoundaryType.Ground
+                bndType = BoundaryType.earth
             Case RBTyp.Innenwand_Bodenplatte_Innen
                 Farbe = Color.FromArgb(255, Color.OrangeRed)
                 Text = "Innenwand auf Bodenplatte (Innen)"
@@ -572,7 +572,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.17
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Wand_Erdreich_Aussen
                 Farbe = Color.FromArgb(255, Color.MediumVioletRed)
                 Text = "Wand zum Erdreich (Einbindung > 1m) (Außen)"
@@ -580,7 +580,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0
                 f_Temp = 0
                 f_Rs = 0
-                bndType = BoundaryType.Ground
+                bndType = BoundaryType.earth
             Case RBTyp.Wand_Erdreich_Innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Wand zum Erdreich (Einbindung > 1m) (Innen)"
@@ -588,7 +588,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Kellerdecke_unbeheizt_aussen
                 Farbe = Color.FromArgb(255, 0, 200, 0)
                 Text = "Kellerdecke zum unbeheiztem Keller (Außen)"
@@ -596,7 +596,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.17
                 f_Temp = 10
                 f_Rs = 0.17
-                bndType = BoundaryType.ExternalAir
+                bndType = BoundaryType.outside
             Case RBTyp.Kellerdecke_unbeheizt_innen
                 Farbe = Color.FromArgb(255, Color.OrangeRed)
                 Text = "Kellerdecke zum unbeheiztem Keller (Innen)"
@@ -604,7 +604,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.17
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Wand_unbeheizt_Aussen
                 Farbe = Color.FromArgb(255, Color.DarkGreen)
                 Text = "Wand zum unbeheiztem Keller (Außen)"
@@ -612,7 +612,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.13
                 f_Temp = 10
                 f_Rs = 0.13
-                bndType = BoundaryType.ExternalAir
+                bndType = BoundaryType.outside
             Case RBTyp.Wand_unbeheizt_Innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Wand zum unbeheiztem Keller (Innen)"
@@ -620,7 +620,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Tuer_Fenster_aussen
                 Farbe = Color.FromArgb(255, Color.DarkBlue)
                 Text = "Tür/Fenster (Außen)"
@@ -628,7 +628,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.04
                 f_Temp = -5
                 f_Rs = 0.04
-                bndType = BoundaryType.ExternalAir
+                bndType = BoundaryType.outside
             Case RBTyp.Tuer_Fenster_innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Tür/Fenster (Innen)"
@@ -636,7 +636,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.13
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Geschossdecke_unbeheizter_Dachraum_Aussen
                 Farbe = Color.FromArgb(255, Color.Magenta)
                 Text = "Obere Geschossdecke (Dachraum unbeheizt) (Außen)"
@@ -644,7 +644,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.1
                 f_Temp = -5
                 f_Rs = 0.1
-                bndType = BoundaryType.ExternalAir
+                bndType = BoundaryType.outside
             Case RBTyp.Geschossdecke_unbeheizter_Dachraum_Innen
                 Farbe = Color.FromArgb(150, Color.DarkViolet)
                 Text = "Obere Geschossdecke (Dachraum unbeheizt) (Innen)"
@@ -652,7 +652,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.1
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Dach_Aussen
                 Farbe = Color.FromArgb(255, Color.Blue)
                 Text = "Dach (als Systemgrenze) (Außen)"
@@ -660,7 +660,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.1
                 f_Temp = -5
                 f_Rs = 0.04
-                bndType = BoundaryType.ExternalAir
+                bndType = BoundaryType.outside
             Case RBTyp.Dach_Innen
                 Farbe = Color.FromArgb(150, Color.DarkViolet)
                 Text = "Dach (als Systemgrenze) (Innen)"
@@ -668,7 +668,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.1
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.InternalAir
+                bndType = BoundaryType.inside
             Case RBTyp.Erdreich_Spezial
                 Farbe = Color.FromArgb(255, Color.MediumVioletRed)
                 Text = "Erdreich"
@@ -676,7 +676,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0
                 f_Temp = 0
                 f_Rs = 0
-                bndType = BoundaryType.Ground
+                bndType = BoundaryType.earth
         End Select
 
         detail.CreateHeatBoundary(bndType, poly, Farbe, Text, Psi_Temp, Psi_Rs, f_Temp, f_Rs)
@@ -689,7 +689,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Vorschaubild_laden(ByVal Bildname As String)
 
         If System.IO.File.Exists(My.Application.Info.DirectoryPath & "\Plugins\" & "C1Assistent" & "\" & Bildname) = True Then
-            PictureBox_Vorschau.Image = System.Drawing.Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\" & "C1Assistent" & "\" & Bildname)
+            PictureBox_Vorschau.Image = System.Drawing.Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\" & "C1Assistent" & "\" & Bildname).Replace("\"c, System.IO.Path.DirectorySeparatorChar))
         End If
 
     End Sub

@@ -85,7 +85,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The path is built from the application directory, not the working directory.
         ' Image.FromFile throws if the file is missing and keeps the file open while the image is
         ' in use.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_22.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_22.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
 
 

@@ -44,7 +44,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_63_Vorschau()
         ' Image.FromFile throws FileNotFoundException when the picture is missing below the
         ' application folder, and keeps the file open while the image is in use.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_63.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_63.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     Private Sub Detail_63_Abmessungen()
     End Sub
@@ -72,7 +72,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Vorlage_Vorschau(64)
     End Sub
     Private Sub Detail_64_Vorschau()
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_64.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_64.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     Private Sub Detail_64_Abmessungen()
     End Sub
@@ -100,7 +100,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Vorlage_Vorschau(65)
     End Sub
     Private Sub Detail_65_Vorschau()
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_65.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_65.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     Private Sub Detail_65_Abmessungen()
     End Sub
@@ -129,7 +129,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_70_Setzen()
         Dim i As Integer
         ' Only slots 1 to 8 are filled; slot 0 and slots 9 and 10 stay Nothing.
-        Dim t_Material(0 To 10) As CyAEC.Materials.IAECMaterial
+        Dim t_Material(0 To 10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Berechungsart_Setzen(1, False, False, False, False, False, True)
 
@@ -169,7 +169,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
     End Sub
     Private Sub Detail_70_Vorschau()
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_70.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_70.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     Private Sub Detail_70_Abmessungen()
         ' Every thickness is read from the field Text with CSng, which follows the current culture

@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(8)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(8)))
-            Dim origin_material As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim origin_material As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             view.CreateHeatArea(a_Area, origin_material)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(1)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(4)))
-            Dim origin_material1 As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim origin_material1 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             view.CreateHeatArea(a_Area, origin_material1)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
@@ -98,7 +98,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(3)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(4)))
-            Dim origin_material10 As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim origin_material10 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
             view.CreateHeatArea(a_Area, origin_material10)
 
             'Estrich
@@ -107,10 +107,10 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(8)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(8)))
-            Dim origin_material11 As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim origin_material11 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
             ' The two full material-5 wall parts are meshed at Low_Density, while the material-5
             ' block inside the slab band uses Default_Intern.
-            view.CreateHeatArea(a_Area, origin_material11, , eMeshDensity.Low_Density)
+            view.CreateHeatArea(a_Area, origin_material11, , eMeshDensity.gross)
 
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
@@ -118,16 +118,16 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(1)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
-            Dim origin_material2 As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material2, , eMeshDensity.Low_Density)
+            Dim origin_material2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            view.CreateHeatArea(a_Area, origin_material2, , eMeshDensity.gross)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(5)))
-            Dim origin_material3 As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material3, , eMeshDensity.Default_Intern)
+            Dim origin_material3 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            view.CreateHeatArea(a_Area, origin_material3, , eMeshDensity.middle)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
@@ -136,7 +136,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
             ' Material 6 spans the whole height at the outer face, including the slab band, so the
             ' band blocks start at X_Punkt(2).
-            Dim origin_material4 As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim origin_material4 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
             view.CreateHeatArea(a_Area, origin_material4)
 
             'Erdreich
@@ -147,8 +147,8 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
-            Dim origin_material5 As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material5, , eMeshDensity.Low_Density)
+            Dim origin_material5 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            view.CreateHeatArea(a_Area, origin_material5, , eMeshDensity.gross)
 
 
             'Randbedingung
@@ -159,7 +159,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(6)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(7)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(7)))
-            Dim origin_material6 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim origin_material6 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
             view.CreateHeatArea(a_Area, origin_material6)
 
             'Erdreich
@@ -168,16 +168,16 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(6)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(6)))
-            Dim origin_material7 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material7, , eMeshDensity.Default_Intern)
+            Dim origin_material7 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            view.CreateHeatArea(a_Area, origin_material7, , eMeshDensity.middle)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(6)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(6)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(7)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(7)))
-            Dim origin_material8 As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material8, , eMeshDensity.Default_Intern)
+            Dim origin_material8 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            view.CreateHeatArea(a_Area, origin_material8, , eMeshDensity.middle)
 
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
@@ -187,8 +187,8 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
-            Dim origin_material9 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material9, , eMeshDensity.Default_Intern)
+            Dim origin_material9 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            view.CreateHeatArea(a_Area, origin_material9, , eMeshDensity.middle)
 
             'Innnere
 
@@ -230,7 +230,7 @@ RB_Innen_2_f_Rs)
             ' on the top, bottom or right edges.
             outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
             outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
-            view.CreateHeatBoundary(BoundaryType.Outside1, outside1, _
+            view.CreateHeatBoundary(BoundaryType.outside, outside1, _
 RB_Aussen_1_Farbe, _
 RB_Aussen_1_Text, _
 RB_Aussen_1_Psi_Temp, _
@@ -249,9 +249,9 @@ RB_Aussen_1_f_Rs)
             ' view's setting unchanged.
             Select Case Auswahl_Berechungsart
                 Case 0 ' Berechnet AAW Warmeverlust
-                    view.CalculationType = eCalculationType.Flaechenbezogen
+                    view.CalculationType = eCalculationType.psiValue
                 Case 2
-                    view.CalculationType = eCalculationType.Gesamt
+                    view.CalculationType = eCalculationType.fRSI
             End Select
             ' Mass -> Dicke Wand
             Masskette_einfuegen(view, Punkt(50), Punkt(53), -0.2, "AAW")
@@ -350,7 +350,7 @@ RB_Aussen_1_f_Rs)
         ' Bitmap.FromFile throws FileNotFoundException if Bild_81.png is absent from
         ' Plugins\C1Assistent under the application folder. GDI+ keeps the file locked while the
         ' image is loaded.
-        PictureBox_Vorschau.Image = System.Drawing.Bitmap.FromFile(My.Application.Info.DirectoryPath & "\Plugins\" & "C1Assistent\" & "Bild_81.png")
+        PictureBox_Vorschau.Image = System.Drawing.Bitmap.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\" & "C1Assistent\" & "Bild_81.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
 
     Private Sub Detail_81_Abmessungen()

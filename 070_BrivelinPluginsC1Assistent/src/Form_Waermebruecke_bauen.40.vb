@@ -93,7 +93,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline = New Poly2
         Polyline.AddPoint(Punkt(1))
         Polyline.AddPoint(Punkt(6))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Temperature, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.outside, Polyline,
                 RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -101,14 +101,14 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline.AddPoint(Punkt(5))
         Polyline.AddPoint(Punkt(16))
         Polyline.AddPoint(Punkt(20))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         Polyline = New Poly2
         Polyline.AddPoint(Punkt(14))
         Polyline.AddPoint(Punkt(24))
         Polyline.AddPoint(Punkt(10))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -119,9 +119,9 @@ Partial Public Class Form_Waermebruecke_bauen
         ' as created.
         Select Case ArtBerechnung
             Case 0, 1
-                psiDetailElement.CalculationType = eCalculationType.CalcType_psi_Temp
+                psiDetailElement.CalculationType = eCalculationType.psiValue
             Case 2
-                psiDetailElement.CalculationType = eCalculationType.CalcType_psi_Rsi
+                psiDetailElement.CalculationType = eCalculationType.fRSI
         End Select
 
         ' Bemaßung einfügen
@@ -150,7 +150,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Anzahl_Materialien As Integer
         ' Indices 1 to 7 match the selector and thickness field numbers. The other indices stay
         ' Nothing.
-        Dim AecMaterial(10) As Materials.IAECMaterial
+        Dim AecMaterial(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Berechungsart_Setzen(1, False, False, False, False, False, False)
         Anzahl_Materialien = 7
@@ -186,8 +186,8 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_82_Vorschau()
         ' The path is relative to the application directory. Image.FromFile throws if the file is
         ' missing and keeps the file open while the image is held.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath _
-            & "\Plugins\C1Assistent\Bild_82.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath _
+            & "\PlugIns\C1Assistent\Bild_82.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
     ''' <summary>
     ''' Origin is at the inner wall face on top of the screed. x grows into the room and y grows
@@ -346,7 +346,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline = New Poly2
         Polyline.AddPoint(Punkt(1))
         Polyline.AddPoint(Punkt(6))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Temperature, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.outside, Polyline,
                 RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -356,7 +356,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline.AddPoint(Punkt(5))
         Polyline.AddPoint(Punkt(21))
         Polyline.AddPoint(Punkt(19))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         ' Second indoor boundary runs along the slab underside to corner 22 and then down the
@@ -366,7 +366,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polyline.AddPoint(Punkt(12))
         Polyline.AddPoint(Punkt(22))
         Polyline.AddPoint(Punkt(10))
-        psiDetailElement.CreateHeatBoundary(BoundaryType.Heat, Polyline,
+        psiDetailElement.CreateHeatBoundary(BoundaryType.inside, Polyline,
                 RB_Innen_2_Farbe, RB_Innen_2_Text,
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -377,9 +377,9 @@ Partial Public Class Form_Waermebruecke_bauen
         ' as created.
         Select Case ArtBerechnung
             Case 0, 1
-                psiDetailElement.CalculationType = eCalculationType.CalcType_psi_Temp
+                psiDetailElement.CalculationType = eCalculationType.psiValue
             Case 2
-                psiDetailElement.CalculationType = eCalculationType.CalcType_psi_Rsi
+                psiDetailElement.CalculationType = eCalculationType.fRSI
         End Select
 
         ' Bemaßung einfügen

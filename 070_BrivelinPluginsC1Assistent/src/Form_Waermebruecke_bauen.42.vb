@@ -7,7 +7,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Anzahl_Schichten As Integer
         ' Index 0 is never used. The loop below fills indices 1 to 7, so Auswahl_Material needs at
         ' least eight elements.
-        Dim Schicht_Material(10) As CyAEC.Materials.IAECMaterial
+        Dim Schicht_Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Berechungsart_Setzen(1, False, False, False, False, False, False)
 
@@ -16,15 +16,15 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialauswahl_aktivieren(Anzahl_Schichten)
         Materialdicke_aktivieren(Anzahl_Schichten)
 
-        Schicht_Material(1) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Holzwerkstoffplatte)
-        Schicht_Material(2) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Schicht_Material(3) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Holzwerkstoffplatte)
-        Schicht_Material(4) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Schicht_Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Holzwerkstoffplatte)
+        Schicht_Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Schicht_Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Holzwerkstoffplatte)
+        Schicht_Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
 
-        Schicht_Material(5) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Holz)
+        Schicht_Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Holz)
 
-        Schicht_Material(6) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Schicht_Material(7) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Holzwerkstoffplatte)
+        Schicht_Material(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Schicht_Material(7) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Holzwerkstoffplatte)
 
         For Nr_Schicht As Integer = 1 To Anzahl_Schichten
             Auswahl_Material(Nr_Schicht).InitMaterialSelector(Schicht_Material(Nr_Schicht))
@@ -46,7 +46,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_84_Vorschau()
         ' FromFile throws if the picture is missing. It also keeps the file open for as long as
         ' the image is alive.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_84.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_84.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
 
     Private Sub Detail_84_Abmessungen()

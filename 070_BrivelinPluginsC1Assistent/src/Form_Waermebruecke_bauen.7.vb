@@ -240,10 +240,10 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' The message depends on the detail's calculation type. Any type other than
                 ' Psi_Wert and fRSi_Wert gets the generic failure text.
                 Select Case Berechnungsart
-                    Case eCalculationType.Psi_Wert
+                    Case eCalculationType.psiValue
                         MessageBox.Show("Die Berechnung des Psi-Wertes ist fehlgeschlagen")
 
-                    Case eCalculationType.fRSi_Wert
+                    Case eCalculationType.fRSI
                         MessageBox.Show("Die Berechnung des fRSI-Wertes ist fehlgeschlagen")
 
                     Case Else
@@ -311,7 +311,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' Bitmap.FromFile throws if the file is missing. It keeps the file open for as long as the
         ' image is alive.
-        Me.PictureBox_Vorschau.Image = Bitmap.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_1.png")
+        Me.PictureBox_Vorschau.Image = Bitmap.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_1.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
 
     End Sub
 

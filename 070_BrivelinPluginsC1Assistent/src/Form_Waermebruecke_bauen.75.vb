@@ -38,25 +38,25 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
 
             'Fläche Stahlbeton 30cm
-            Dim Beton As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim Beton As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
             'Fläche Estrich + XPS
-            Dim Estrich As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Estrich2 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Trennwand As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim XPS As CyAEC.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
-            Dim Kellerfenster As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim Estrich As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Estrich2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Trennwand As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim XPS As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
+            Dim Kellerfenster As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
             Dim PolyStahlbeton As New Poly2         'Poly1 für Stahlbeton 30cm
             PolyStahlbeton.AddPoint(Punkt(5))       'Außen unten
             PolyStahlbeton.AddPoint(Punkt(6))       'Außen oben
             PolyStahlbeton.AddPoint(Punkt(9))       'Innen oben
             PolyStahlbeton.AddPoint(Punkt(3))       'Innen unten
-            PsiDetail.CreateHeatArea(PolyStahlbeton, Beton, False, eMeshDensity.Normal, False)
+            PsiDetail.CreateHeatArea(PolyStahlbeton, Beton, False, eMeshDensity.middle, False)
             Dim PolyDaemmung1 As New Poly2         'Poly2 für Dämmung- 6cm
             PolyDaemmung1.AddPoint(Punkt(1))       'Außen unten
             PolyDaemmung1.AddPoint(Punkt(2))       'Außen oben
             PolyDaemmung1.AddPoint(Punkt(8))       'Innen oben
             PolyDaemmung1.AddPoint(Punkt(5))       'Innen unten
-            PsiDetail.CreateHeatArea(PolyDaemmung1, Estrich, False, eMeshDensity.Coarse, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung1, Estrich, False, eMeshDensity.gross, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
@@ -65,7 +65,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung2.AddPoint(Punkt(8))       'Außen oben
             PolyDaemmung2.AddPoint(Punkt(4))       'Innen oben
             PolyDaemmung2.AddPoint(Punkt(9))       'Innen unten
-            PsiDetail.CreateHeatArea(PolyDaemmung2, Estrich2, False, eMeshDensity.Normal, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung2, Estrich2, False, eMeshDensity.middle, False)
             Daemmung_einfuegen(PsiDetail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(PsiDetail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -76,14 +76,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyLuft1.AddPoint(Punkt(53))
 
 
-            PsiDetail.CreateHeatArea(PolyLuft1, Trennwand, False, eMeshDensity.VeryFine, False)
+            PsiDetail.CreateHeatArea(PolyLuft1, Trennwand, False, eMeshDensity.veryTenuous, False)
             Dim PolyLuft2 As New Poly2
             PolyLuft2.AddPoint(Punkt(30))
             PolyLuft2.AddPoint(Punkt(31))
             PolyLuft2.AddPoint(Punkt(32))
             PolyLuft2.AddPoint(Punkt(33))
             Dim Luft As IAECMaterial = Auswahl_Material(0).AecMaterial
-            PsiDetail.CreateHeatArea(PolyLuft2, Luft, True, eMeshDensity.VeryFine, False)
+            PsiDetail.CreateHeatArea(PolyLuft2, Luft, True, eMeshDensity.veryTenuous, False)
 
             Dim PolyLuft3 As New Poly2
             PolyLuft3.AddPoint(Punkt(40))
@@ -92,14 +92,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyLuft3.AddPoint(Punkt(43))
             PolyLuft3.AddPoint(Punkt(44))
             PolyLuft3.AddPoint(Punkt(45))
-            PsiDetail.CreateHeatArea(PolyLuft3, Luft, True, eMeshDensity.VeryFine, False)
+            PsiDetail.CreateHeatArea(PolyLuft3, Luft, True, eMeshDensity.veryTenuous, False)
 
             Dim Yton As New Poly2                                  'Poly3 für Luftschicht Stahlbecke
             Yton.AddPoint(Punkt(20))
             Yton.AddPoint(Punkt(21))
             Yton.AddPoint(Punkt(22))
             Yton.AddPoint(Punkt(23))
-            PsiDetail.CreateHeatArea(Yton, Kellerfenster, False, eMeshDensity.VeryFine, True)
+            PsiDetail.CreateHeatArea(Yton, Kellerfenster, False, eMeshDensity.veryTenuous, True)
 
 
             Dim PolyDaemmung3 As New Poly2                  'Poly4 für Dämmung Kellerwand
@@ -108,7 +108,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung3.AddPoint(Punkt(62))
             PolyDaemmung3.AddPoint(Punkt(63))
 
-            PsiDetail.CreateHeatArea(PolyDaemmung3, XPS, False, eMeshDensity.Normal, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung3, XPS, False, eMeshDensity.middle, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(60), Punkt(61), Punkt(63))
             Dim PolyDaemmung4 As New Poly2                  'Poly4 für Dämmung Kellerwand
@@ -116,7 +116,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung4.AddPoint(Punkt(71))
             PolyDaemmung4.AddPoint(Punkt(72))
             PolyDaemmung4.AddPoint(Punkt(73))
-            PsiDetail.CreateHeatArea(PolyDaemmung4, XPS, False, eMeshDensity.Normal, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung4, XPS, False, eMeshDensity.middle, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(70), Punkt(73), Punkt(71))
             Dim PolyDaemmung5 As New Poly2                  'Poly5 für AussenDaemmung
@@ -124,7 +124,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung5.AddPoint(Punkt(81))
             PolyDaemmung5.AddPoint(Punkt(82))
             PolyDaemmung5.AddPoint(Punkt(83))
-            PsiDetail.CreateHeatArea(PolyDaemmung5, XPS, False, eMeshDensity.Normal, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung5, XPS, False, eMeshDensity.middle, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(80), Punkt(83), Punkt(81))
 
@@ -144,19 +144,19 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly2RB.AddPoint(Punkt(23))
             Poly2RB.AddPoint(Punkt(1))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.Closed, Poly2RB, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.adiabat, Poly2RB, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly3RB As New Poly2 ' Poly fuer RB_Innen_3_gruen
             Poly3RB.AddPoint(Punkt(1))
             Poly3RB.AddPoint(Punkt(3))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.Closed, Poly3RB, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.adiabat, Poly3RB, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim PolyErdreichRB As New Poly2 'Poly fuer RB_Erdreich_1
             PolyErdreichRB.AddPoint(Punkt(72))
             PolyErdreichRB.AddPoint(Punkt(63))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.Soil, PolyErdreichRB, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.earth, PolyErdreichRB, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             ' Only indices 1 and 2 of Wirkungslaenge are used.
             PsiDetail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1.0)
@@ -166,9 +166,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' leaves the calculation type as the view was created.
             Select Case CalcType
                 Case 0, 1
-                    PsiDetail.CalculationType = eCalculationType.psi
+                    PsiDetail.CalculationType = eCalculationType.psiValue
                 Case 2
-                    PsiDetail.CalculationType = eCalculationType.psi_und_Bewertung
+                    PsiDetail.CalculationType = eCalculationType.fRSI
             End Select
 
             ' Dimension chains are drawn only for types 0 and 1, so type 2 gets no dimensions.
@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
     ''' </summary>
     Private Sub Detail_102009_Setzen()
         ' Indices 0 to 10 exist, but only 1 to 6 are filled, and only those are passed on below.
-        Dim Materialien(10) As CyAEC.Materials.IAECMaterial
+        Dim Materialien(10) As Torvolio.CaltaRa.Materials.IAECMaterial
         Berechungsart_Setzen(2, False, False, False, True, False, False)
 
         Dim MaterialAnzahl As Integer = 6
@@ -244,7 +244,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' Image.FromFile throws if the picture is missing and keeps the file locked while the
         ' image is in use.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_102009.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_102009.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
 
     End Sub
     ''' <summary>

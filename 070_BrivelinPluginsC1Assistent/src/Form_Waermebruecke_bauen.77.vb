@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RB_Aussen_1.AddPoint(Punkt(53))
             RB_Aussen_1.AddPoint(Punkt(52))
             RB_Aussen_1.AddPoint(Punkt(42))
-            PsiDetail.CreateHeatBoundary(BoundaryType.OutdoorAir, RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.outside, RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Raumluft, Innnseite Decke
             Dim RB_Innen_2_1 As Poly2 = New Poly2
@@ -201,25 +201,25 @@ Partial Public Class Form_Waermebruecke_bauen
             ' with the same indoor values.
             RB_Innen_2_1.AddPoint(Punkt(23))
             RB_Innen_2_1.AddPoint(Punkt(1))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Raumluft, Innenseite Boden
             Dim RB_Innen_2_2 As Poly2 = New Poly2
             RB_Innen_2_2.AddPoint(Punkt(1))
             RB_Innen_2_2.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_2_3 As Poly2 = New Poly2
             RB_Innen_2_3.AddPoint(Punkt(103))
             RB_Innen_2_3.AddPoint(Punkt(60))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_2_4 As Poly2 = New Poly2
             RB_Innen_2_4.AddPoint(Punkt(60))
             RB_Innen_2_4.AddPoint(Punkt(65))
             RB_Innen_2_4.AddPoint(Punkt(64))
             RB_Innen_2_4.AddPoint(Punkt(73))
-            PsiDetail.CreateHeatBoundary(BoundaryType.IndoorAir, RB_Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '--------------------------------------------------------------------
             '-Auswertebereiche
@@ -235,9 +235,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart auswählen
             Select Case Index
                 Case 0, 1
-                    PsiDetail.CalculationType = eCalculationType.kTemperaturefactor
+                    PsiDetail.CalculationType = eCalculationType.psiValue
                 Case 2
-                    PsiDetail.CalculationType = eCalculationType.kCobond2
+                    PsiDetail.CalculationType = eCalculationType.fRSI
             End Select
             '-------------------------------------------------------------------------------------------------------------
             If Index = 0 Or Index = 1 Then
@@ -290,15 +290,15 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' Order matters: slot n becomes the preselection of Auswahl_Material(n), and the builder
         ' reads the selectors by that index. Slots 4 and 7 both use Material_Putz.
-        Material(1) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
-        Material(2) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Material(3) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
-        Material(4) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material(5) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
-        Material(6) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
-        Material(7) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material(8) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
-        Material(9) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_Flachsturz)
+        Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
+        Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
+        Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
+        Material(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
+        Material(7) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material(8) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
+        Material(9) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_Flachsturz)
 
         For Anzahl_Material = 1 To Index
             Call Auswahl_Material(Anzahl_Material).InitMaterialSelector(Material(Anzahl_Material))
@@ -321,7 +321,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_103004_Vorschau()
         ' Image.FromFile throws when the file is missing and keeps the file locked while the image
         ' is in use.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_103004.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_103004.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
 
     ' Abmessungen übernehmen

@@ -207,17 +207,17 @@ Partial Public Class Form_Waermebruecke_bauen
             If Detail Is Nothing Then Exit Sub
 
             'Materialdefinition
-            Dim Estrich As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            Dim Daemmung As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Putz1 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Putz2 As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Decke_YTONG As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim Fassade As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim Fenster As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
-            Dim Sturz As CyAEC.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
-            Dim Mauerwerk_Reste As CyAEC.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
-            Dim Nutzschicht As CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
-            Dim Material_unsichtbar As CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
+            Dim Estrich As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim Daemmung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Putz1 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Putz2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Decke_YTONG As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim Fassade As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim Fenster As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim Sturz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
+            Dim Mauerwerk_Reste As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
+            Dim Nutzschicht As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim Material_unsichtbar As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
 
             'Wärmegebietsdefinition
             Dim Waermegebiet1 As New CyMath.Geo2D.Poly2
@@ -364,29 +364,29 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_aussen.AddPoint(Punkt(31))
             Kante_aussen.AddPoint(Punkt(30))
             Kante_aussen.AddPoint(Punkt(34))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Rs, Kante_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Kante_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' The inside temperature condition is added as four separate two-point edges, all with
             ' the same RB_Innen_2 values.
             Dim Kante_innen1 As New CyMath.Geo2D.Poly2
             Kante_innen1.AddPoint(Punkt(22))
             Kante_innen1.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Kante_innen2 As New CyMath.Geo2D.Poly2
             Kante_innen2.AddPoint(Punkt(1))
             Kante_innen2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Kante_innen3 As New CyMath.Geo2D.Poly2
             Kante_innen3.AddPoint(Punkt(103))
             Kante_innen3.AddPoint(Punkt(160))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Kante_innen4 As New CyMath.Geo2D.Poly2
             Kante_innen4.AddPoint(Punkt(160))
             Kante_innen4.AddPoint(Punkt(163))
-            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Kante_innen4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Kante_innen4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert Rahmen einfügen
             Detail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)
@@ -395,9 +395,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other value leaves Detail.CalculationType as this code found it.
             Select Case Calculation_Type
                 Case 0, 1
-                    Detail.CalculationType = PlugIns.PsiTherm.eCalculationType.Temperature
+                    Detail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
                 Case 2
-                    Detail.CalculationType = PlugIns.PsiTherm.eCalculationType.TemperatureRadiation
+                    Detail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
             End Select
 
             If Calculation_Type = 0 Or Calculation_Type = 1 Then
@@ -438,7 +438,7 @@ Partial Public Class Form_Waermebruecke_bauen
 #Region "Detail setzen"
     Private Sub Detail_103016_Setzen()
         Dim i As Integer
-        Dim Material(10) As CyAEC.Materials.IAECMaterial
+        Dim Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         'Randbedingung setzen
         Berechungsart_Setzen(1, False, False, False, False, False, False)
@@ -449,16 +449,16 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialdicke_aktivieren(i)
 
         'Materialbelegung
-        Material(1) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
-        Material(2) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Material(3) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Decke_YTONG)
-        Material(4) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
-        Material(5) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
+        Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
+        Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Decke_YTONG)
+        Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WM)
+        Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Fenster)
         ' Layers 6 and 9 both take Material_Putz.
-        Material(6) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material(7) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
-        Material(8) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
-        Material(9) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material(6) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material(7) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
+        Material(8) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_Multipor_WA)
+        Material(9) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
         For iSchicht As Integer = 1 To i
             Auswahl_Material(iSchicht).InitMaterialSelector(Material(iSchicht))
         Next
@@ -484,7 +484,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         ' Image.FromFile throws if the file is missing under the application folder, and it keeps
         ' the file locked while the image is in use.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_103016.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_103016.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
 
     End Sub
 #End Region

@@ -211,19 +211,19 @@ Partial Public Class Form_Waermebruecke_bauen
 
             If Detail Is Nothing Then Exit Sub
 
-            Dim Beton As CyAEC.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            Dim Daemmung As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Forst As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Mauer As CyAEC.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            Dim Mauerwerk_alt As CyAEC.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            Dim Tauwerk As CyAEC.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            Dim Tauwerk_Keil As CyAEC.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
-            Dim Platte As CyAEC.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
-            Dim Luftschicht As CyAEC.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
-            Dim Daemmung_Luftschlitz As CyAEC.Materials.IAECMaterial = Auswahl_Material(9).AecMaterial
-            Dim Estrich As CyAEC.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
+            Dim Beton As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
+            Dim Daemmung As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Forst As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Mauer As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
+            Dim Mauerwerk_alt As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
+            Dim Tauwerk As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
+            Dim Tauwerk_Keil As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
+            Dim Platte As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
+            Dim Luftschicht As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(8).AecMaterial
+            Dim Daemmung_Luftschlitz As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(9).AecMaterial
+            Dim Estrich As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
 
-            Dim Beton_unsichtbar As CyAEC.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
+            Dim Beton_unsichtbar As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material_unsichtbar(0).AecMaterial
             '---PLATTE---------------------------------
             Dim poly_Platte As Geo2D.Poly2 = New Geo2D.Poly2
             ' Every area lists its corners clockwise in the same way, and new areas must keep that
@@ -232,14 +232,14 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Platte.AddPoint(Punkt(6))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Platte.AddPoint(Punkt(9))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Platte.AddPoint(Punkt(3))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Platte, Beton, False, eMeshDensity.fein, False)
+            Detail.CreateHeatArea(poly_Platte, Beton, False, eMeshDensity.tenuous, False)
             '---DÄMMUNG-------------------------------------
             Dim poly_Daemmung As Geo2D.Poly2 = New Geo2D.Poly2
             poly_Daemmung.AddPoint(Punkt(1))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Daemmung.AddPoint(Punkt(2))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Daemmung.AddPoint(Punkt(8))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Daemmung.AddPoint(Punkt(5))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Daemmung, Daemmung, False, eMeshDensity.normal, False)
+            Detail.CreateHeatArea(poly_Daemmung, Daemmung, False, eMeshDensity.middle, False)
             ' Daemmung_einfuegen is called with three or four points. The points chosen give the
             ' rectangle drawn with insulation hatching.
             Daemmung_einfuegen(Detail, Punkt(1), Punkt(2), Punkt(5))
@@ -249,7 +249,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Forst.AddPoint(Punkt(8))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst.AddPoint(Punkt(4))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst.AddPoint(Punkt(9))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Forst, Forst, False, eMeshDensity.fein, False)
+            Detail.CreateHeatArea(poly_Forst, Forst, False, eMeshDensity.tenuous, False)
             Daemmung_einfuegen(Detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(Detail, Punkt(7), Punkt(10), Punkt(9))
             '_____________________________________________________________________________
@@ -260,14 +260,14 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_platte_werner.AddPoint(Punkt(42))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_platte_werner.AddPoint(Punkt(43))     'Punkte im Uhrzeigersinn aufzeichnen
             ' Only this area and the two Estrich areas pass True as the last argument.
-            Detail.CreateHeatArea(poly_platte_werner, Tauwerk, False, eMeshDensity.fein, True)
+            Detail.CreateHeatArea(poly_platte_werner, Tauwerk, False, eMeshDensity.tenuous, True)
             '---FORST platte_________________________________________________
             Dim poly_Forst_Platte As Geo2D.Poly2 = New Geo2D.Poly2
             poly_Forst_Platte.AddPoint(Punkt(40))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_Platte.AddPoint(Punkt(41))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_Platte.AddPoint(Punkt(45))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_Platte.AddPoint(Punkt(44))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Forst_Platte, Forst, False, eMeshDensity.fein, False)
+            Detail.CreateHeatArea(poly_Forst_Platte, Forst, False, eMeshDensity.tenuous, False)
             Daemmung_einfuegen(Detail, Punkt(40), Punkt(41), Punkt(44), Punkt(45))
             '_____________________________________________________________________________
             '---beton_______________________________________________
@@ -276,7 +276,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_beton.AddPoint(Punkt(21))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_beton.AddPoint(Punkt(22))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_beton.AddPoint(Punkt(23))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_beton, Estrich, True, eMeshDensity.sehr_fein, True)
+            Detail.CreateHeatArea(poly_beton, Estrich, True, eMeshDensity.veryTenuous, True)
             '---luftschlitz_______________________________________________
             Dim poly_luftschlitz As Geo2D.Poly2 = New Geo2D.Poly2
             poly_luftschlitz.AddPoint(Punkt(30))         'Punkte im Uhrzeigersinn aufzeichnen
@@ -284,7 +284,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_luftschlitz.AddPoint(Punkt(32))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz.AddPoint(Punkt(33))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz.AddPoint(Punkt(34))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_luftschlitz, Estrich, True, eMeshDensity.sehr_fein, True)
+            Detail.CreateHeatArea(poly_luftschlitz, Estrich, True, eMeshDensity.veryTenuous, True)
             '_____________________________________________________________________________
             '---dämmset fins______________________________________________________________________
             Dim poly_hartbitumen As Geo2D.Poly2 = New Geo2D.Poly2
@@ -294,7 +294,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_hartbitumen.AddPoint(Punkt(53))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_hartbitumen.AddPoint(Punkt(54))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_hartbitumen.AddPoint(Punkt(55))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_hartbitumen, Luftschicht, False, eMeshDensity.fein, False)
+            Detail.CreateHeatArea(poly_hartbitumen, Luftschicht, False, eMeshDensity.tenuous, False)
             Daemmung_einfuegen(Detail, Punkt(55), Punkt(50), Punkt(51))
             Daemmung_einfuegen(Detail, Punkt(53), Punkt(54), Punkt(52))
             '---dämmset_luft______________________________________________________________________
@@ -303,7 +303,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_luftschlitz_daemmung.AddPoint(Punkt(61))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_daemmung.AddPoint(Punkt(62))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_daemmung.AddPoint(Punkt(63))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_luftschlitz_daemmung, Forst, False, eMeshDensity.fein, False)
+            Detail.CreateHeatArea(poly_luftschlitz_daemmung, Forst, False, eMeshDensity.tenuous, False)
             Daemmung_einfuegen(Detail, Punkt(60), Punkt(61), Punkt(63), Punkt(62))
             '---STAHLBETON________________________________________________________
             Dim poly_stahlbeton As Geo2D.Poly2 = New Geo2D.Poly2
@@ -311,7 +311,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_stahlbeton.AddPoint(Punkt(101))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_stahlbeton.AddPoint(Punkt(102))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_stahlbeton.AddPoint(Punkt(103))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_stahlbeton, Mauerwerk_alt, False, eMeshDensity.sehr_fein, False)
+            Detail.CreateHeatArea(poly_stahlbeton, Mauerwerk_alt, False, eMeshDensity.veryTenuous, False)
 
             '---DÄMMUNG_PLATTE_______________________________________________
             Dim poly_daemmung_platte As Geo2D.Poly2 = New Geo2D.Poly2
@@ -319,7 +319,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_daemmung_platte.AddPoint(Punkt(121))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_daemmung_platte.AddPoint(Punkt(122))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_daemmung_platte.AddPoint(Punkt(123))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_daemmung_platte, Beton_unsichtbar, False, eMeshDensity.fein, False)
+            Detail.CreateHeatArea(poly_daemmung_platte, Beton_unsichtbar, False, eMeshDensity.tenuous, False)
 
             '---LUFTSCHICHT_VENTILIERT________________________________________
             Dim poly_luftschlitz_nonpaced As Geo2D.Poly2 = New Geo2D.Poly2
@@ -327,7 +327,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_luftschlitz_nonpaced.AddPoint(Punkt(131))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_nonpaced.AddPoint(Punkt(132))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_nonpaced.AddPoint(Punkt(133))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_luftschlitz_nonpaced, Daemmung_Luftschlitz, False, eMeshDensity.normal, False)
+            Detail.CreateHeatArea(poly_luftschlitz_nonpaced, Daemmung_Luftschlitz, False, eMeshDensity.middle, False)
 
             '---MAUERWERK_____________________________________________________
             Dim poly_Mauerwerk As Geo2D.Poly2 = New Geo2D.Poly2
@@ -335,7 +335,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Mauerwerk.AddPoint(Punkt(161))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Mauerwerk.AddPoint(Punkt(162))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Mauerwerk.AddPoint(Punkt(163))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Mauerwerk, Tauwerk_Keil, False, eMeshDensity.normal, False)
+            Detail.CreateHeatArea(poly_Mauerwerk, Tauwerk_Keil, False, eMeshDensity.middle, False)
 
             '---TAUWERK________________________________________________________
             Dim poly_Tauwerk As Geo2D.Poly2 = New Geo2D.Poly2
@@ -343,7 +343,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Tauwerk.AddPoint(Punkt(171))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Tauwerk.AddPoint(Punkt(172))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Tauwerk.AddPoint(Punkt(173))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Tauwerk, Platte, False, eMeshDensity.sehr_fein, False)
+            Detail.CreateHeatArea(poly_Tauwerk, Platte, False, eMeshDensity.veryTenuous, False)
 
             '---FORST______________________________________________________________
             Dim poly_Forst_rest As Geo2D.Poly2 = New Geo2D.Poly2
@@ -351,7 +351,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Forst_rest.AddPoint(Punkt(181))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_rest.AddPoint(Punkt(182))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_rest.AddPoint(Punkt(183))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Forst_rest, Daemmung_Luftschlitz, False, eMeshDensity.normal, False)
+            Detail.CreateHeatArea(poly_Forst_rest, Daemmung_Luftschlitz, False, eMeshDensity.middle, False)
 
             '---RANDBEDINGUNGEN__________________________________________________________
 
@@ -363,28 +363,28 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_RB_Aussen_1.AddPoint(Punkt(31))
             poly_RB_Aussen_1.AddPoint(Punkt(30))
             poly_RB_Aussen_1.AddPoint(Punkt(34))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_aussen_LW, poly_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.outside, poly_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim poly_RB_Innen_1 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_1.AddPoint(Punkt(22))
             poly_RB_Innen_1.AddPoint(Punkt(1))
             ' All four inner boundaries use the RB_Innen_2 values. Changing those fields changes
             ' every inner side at once.
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim poly_RB_Innen_2 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_2.AddPoint(Punkt(1))
             poly_RB_Innen_2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim poly_RB_Innen_3 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_3.AddPoint(Punkt(103))
             poly_RB_Innen_3.AddPoint(Punkt(160))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim poly_RB_Innen_4 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_4.AddPoint(Punkt(160))
             poly_RB_Innen_4.AddPoint(Punkt(163))
-            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             '_U-WERT_______________________________________________________________________________________________________
 
             Detail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
@@ -393,9 +393,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' has.
             Select Case Berechnungsart
                 Case 0, 1 'KANTG, EnEV, Baubestand
-                    Detail.CalculationType = eCalculationType.EnEV_KanteOG
+                    Detail.CalculationType = eCalculationType.psiValue
                 Case 2    'Mittelwand
-                    Detail.CalculationType = eCalculationType.EnEV_MittelwandOG
+                    Detail.CalculationType = eCalculationType.fRSI
             End Select
             '_BESCHRIFTUNG_____________________________________________________________________________________________________
             If Berechnungsart = 0 Or Berechnungsart = 1 Then 'KANTG, Baubestand
@@ -437,7 +437,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_104001_Setzen()
 
         ' Indices 0 to 10 exist, but only 1 to max_material are filled and passed on.
-        Dim Material(10) As CyAEC.Materials.IAECMaterial
+        Dim Material(10) As Torvolio.CaltaRa.Materials.IAECMaterial
 
         Berechungsart_Setzen(2, False, False, False, False, False, False)                    '104001_1 (Innentür in Innenwand)
 
@@ -447,11 +447,11 @@ Partial Public Class Form_Waermebruecke_bauen
         Materialauswahl_aktivieren(max_material)
         Materialdicke_aktivieren(max_material)
 
-        Material(1) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
-        Material(2) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
-        Material(3) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
-        Material(4) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
-        Material(5) = CyAEC.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
+        Material(1) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Estrich)
+        Material(2) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Daemmung)
+        Material(3) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Stahlbeton)
+        Material(4) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Putz)
+        Material(5) = Torvolio.CaltaRa.AECManager.MaterialDatabase.FindMaterial(Material_Mauerwerk_YTONG_WD)
 
         ' Selectors 1 to max_material must exist in Auswahl_Material. Whatever FindMaterial
         ' returns is handed on unchanged.
@@ -473,7 +473,7 @@ Partial Public Class Form_Waermebruecke_bauen
     Private Sub Detail_104001_Vorschau()
         ' The image path is built from the application directory. Image.FromFile throws if the
         ' file is missing and keeps the file open while the image is in use.
-        PictureBox_Vorschau.Image = System.Drawing.Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_104001" & ".png")
+        PictureBox_Vorschau.Image = System.Drawing.Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_104001" & ".png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
 
 #End Region

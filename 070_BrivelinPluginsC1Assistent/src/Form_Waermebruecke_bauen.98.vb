@@ -58,7 +58,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The path is built from the application folder. Image.FromFile throws if the file is
         ' missing or is not a readable image, and it keeps the file open while the image is in
         ' use.
-        PictureBox_Vorschau.Image = Image.FromFile(My.Application.Info.DirectoryPath & "\Plugins\C1Assistent\Bild_107005.png")
+        PictureBox_Vorschau.Image = Image.FromFile((My.Application.Info.DirectoryPath & "\PlugIns\C1Assistent\Bild_107005.png").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
     End Sub
 
     ''' <summary>

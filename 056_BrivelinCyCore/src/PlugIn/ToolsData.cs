@@ -28,8 +28,9 @@ namespace Torvolio.CyCore.PlugIn
 			ButtonWithoutState = Button,
 			// a toggle of a toolbar (on/off): a state button of the window
 			ToggleSingle = StateButton,
-			Simple = 8,
-			Popup,
+			// a push button under the Brivelin window's name (the C1 assistant's tools)
+			Simple = Button,
+			Popup = 9,
 			// one kind under the names its callers give it (the window reads Menu, PopupMenu and PopUpMenu alike)
 			PopupMenu = PopUpMenu,
 			PopUpMenu = 11,
