@@ -1,7 +1,4 @@
 using System;
-using Torvolio.CaltaRa.Elements;
-using Torvolio.CyGUI.Base;
-using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements
 {
@@ -10,7 +7,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
     /// through the base values.
     /// </summary>
     [Serializable()]
-    public class HeatFlowColorProperties : AECProperties, ICloneable, System.Runtime.Serialization.ISerializable, ICyDialogPageProvider, ICyDialogDefaultsProvider
+    public class HeatFlowColorProperties : PsiDetailLayerProperties
     {
         /// <summary>
         /// Constructor.
@@ -36,64 +33,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         {
         }
 
-        public override void GetObjectData(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
-        {
-            base.GetObjectData(info, context);
-        }
-
         public override object Clone()
         {
             return new HeatFlowColorProperties(this);
         }
-
-        public override void CopyValuesTo(CyDialogData destination)
-        {
-            if (destination == null)
-            {
-                throw new BaseArgumentNullException("destination");
-            }
-
-            if (object.ReferenceEquals(destination, this)) return;
-
-            if (!(destination is HeatFlowColorProperties))
-            {
-                throw new BaseArgumentException("with this type!", "destination");
-            }
-
-            base.CopyValuesTo(destination);
-        }
-
-        #region Methods for ICyDialogPageProvider
-
-        public bool AddDialogPages(CyDialogPageArgs args)
-        {
-            AddDialogPagesEventArgs pdeArgs = new AddDialogPagesEventArgs(args);
-
-            FireAddingDialogPages(pdeArgs);
-            FireAddedDialogPages(pdeArgs);
-            return (true);
-        }
-
-        #endregion
-
-        #region Methods for ICyDialogDefaultsProvider
-
-        /// <summary>
-        /// Nothing of its own is read; true when a config category is present.
-        /// </summary>
-        public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
-        {
-            return eventArgs.ConfigCategory != null;
-        }
-
-        /// <summary>
-        /// Nothing of its own is written.
-        /// </summary>
-        public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
-        {
-            return false;
-        }
-
-        #endregion
     }
 }

@@ -20,7 +20,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 	/// printout settings and the position lettering.
 	/// </summary>
 	[Serializable]
-	public class PsiDetailProperties : AECProperties, ICloneable, ISerializable, ICyDialogPageProvider, ICyDialogDefaultsProvider
+	public class PsiDetailProperties : PsiThermProperties
 	{
 		#region fields
 
@@ -367,8 +367,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			}
 		}
 
-		private void Copy(PsiDetailProperties s)
+		protected override void Copy(PsiThermProperties source)
 		{
+			PsiDetailProperties s = (PsiDetailProperties)source;
 			calcType = s.calcType;
 			modus = s.modus;
 			calcWithMultiTemp = s.calcWithMultiTemp;
@@ -646,94 +647,31 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			return new PsiDetailProperties(this);
 		}
 
-		/// <summary>
-		/// Copies the base values and then all values of this class. A null destination throws,
-		/// copying onto itself does nothing.
-		/// </summary>
-		public override void CopyValuesTo(CyDialogData destination)
-		{
-			if (destination == null)
-			{
-				throw new BaseArgumentNullException("destination");
-			}
-			if (object.ReferenceEquals(destination, this))
-			{
-				return;
-			}
-			PsiDetailProperties dest = destination as PsiDetailProperties;
-			if (dest == null)
-			{
-				throw new BaseArgumentException("destination must be castable into a PsiDetailProperties", "destination");
-			}
-			base.CopyValuesTo(destination);
-			dest.Copy(this);
-		}
-
 		#endregion methods
-
-		#region ICyDialogPageProvider Member
-
-		public bool AddDialogPages(CyDialogPageArgs args)
-		{
-			AddDialogPagesEventArgs eventargs = new AddDialogPagesEventArgs(args);
-			FireAddingDialogPages(eventargs);
-			FireAddedDialogPages(eventargs);
-			return true;
-		}
-
-		#endregion ICyDialogPageProvider Member
 
 		#region ICyDialogDefaultsProvider Member
 
 		/// <summary>
-		/// Reads the settings from the category; false when there is none or reading fails.
+		/// Reads the values from the category.
 		/// </summary>
-		public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
+		protected override void ReadConfig(CyConfigCategory configCategory)
 		{
-			try
+			foreach (KeyValuePair<string, object> pair in GetValues())
 			{
-				CyConfigCategory configCategory = eventArgs.ConfigCategory;
-				if (configCategory == null)
-				{
-					return false;
-				}
-				foreach (KeyValuePair<string, object> pair in GetValues())
-				{
-					object value = pair.Value;
-					configCategory.ReadEntry(pair.Key, ref value);
-					ReadValue(pair.Key, value);
-				}
-				return true;
-			}
-			catch (Exception exception)
-			{
-				Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return false;
+				object value = pair.Value;
+				configCategory.ReadEntry(pair.Key, ref value);
+				ReadValue(pair.Key, value);
 			}
 		}
 
 		/// <summary>
-		/// Writes the same keys that <see cref="ReadDefaults"/> reads; false without a category.
+		/// Writes the same values into the category.
 		/// </summary>
-		public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
+		protected override void WriteConfig(CyConfigCategory configCategory)
 		{
-			try
+			foreach (KeyValuePair<string, object> pair in GetValues())
 			{
-				CyConfigCategory configCategory = eventArgs.ConfigCategory;
-				if (configCategory == null)
-				{
-					return false;
-				}
-				foreach (KeyValuePair<string, object> pair in GetValues())
-				{
-					configCategory.SetValue(pair.Key, pair.Value);
-				}
-				return true;
-			}
-			catch (Exception exception)
-			{
-				Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return false;
+				configCategory.SetValue(pair.Key, pair.Value);
 			}
 		}
 

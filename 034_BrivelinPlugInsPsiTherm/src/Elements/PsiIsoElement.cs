@@ -1,14 +1,6 @@
 using System;
-using System.Collections;
 using Torvolio.CyCore;
-using Torvolio.CyCore.V2D;
-using Torvolio.CyMath;
-using Torvolio.CyMath.Geo2D;
-using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.PrilaZo;
-using Torvolio.CaltaRa.Elements;
-using Brivelin.PlugIns.PsiTherm.V2D;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements
 {
@@ -17,7 +9,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
     /// <see cref="PsiDetailElement"/> and is shown or hidden with its picture settings.
     /// </summary>
     [Serializable()]
-    public class PsiIsoElement : AECElement, ICloneable, System.Runtime.Serialization.ISerializable, IPsiThermElement
+    public class PsiIsoElement : PsiDetailLayerElement
     {
         #region member functions
 
@@ -26,9 +18,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         /// sits among other drawn elements.
         /// </summary>
         public PsiIsoElement(Document doc, PsiIsoProperties properties)
-            : base(doc)
+            : base(doc, 18)
         {
-            this.DrawingPriority = 18;
         }
 
         /// <summary>
@@ -47,137 +38,21 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         {
         }
 
-        /// <summary>
-        /// Clone, the same thing as the copy constructor, but with a new guid.
-        /// </summary>
-        public override object Clone()
-        {
-            PsiIsoElement cloneObj = new PsiIsoElement(this);
-            cloneObj.objectGuid = System.Guid.NewGuid();
-            return cloneObj;
-        }
-
         #endregion
-
-        #region IPsiThermElement
-
-        public bool IsPartOfPsiTherm
-        {
-            get { return true; }
-        }
-
-        public bool NewCalculationIsNecessary
-        {
-            get { return false; }
-        }
-
-        #endregion IPsiThermElement
 
         #region function members
 
         /// <summary>
-        /// The layer follows its detail: it is not resized, rotated or mirrored by itself.
+        /// Draws the FEM plot of the detail as isotherms.
         /// </summary>
-        public override bool IsMutableBy(Modifications modification)
+        protected override void InsertPlot(ViewMan2D viewMan, PsiDetailElement PsiDetElem)
         {
-            if (FlagSet.AnyFlagsSet(modification, Modifications.Resize | Modifications.Rotate | Modifications.Mirror))
-                return false;
-
-            return true;
-        }
-
-        public override void UpdateModified(BaseObjectEventArgs eventArgs)
-        {
-        }
-
-        /// <summary>
-        /// Only an undo entry is recorded; the plot itself belongs to the detail.
-        /// </summary>
-        public override void Move(Vector3 translation, bool createUndoEntry)
-        {
-            if (createUndoEntry)
-            {
-                bool bOk = this.Document.DocUndoManager.AddElement(this);
-            }
-        }
-
-        public override void Transform(Matrix4 matrix, bool createUndoEntry)
-        {
-        }
-
-        /// <summary>
-        /// This function adds the internal 2D representation of the object to the
-        /// given 2D viewmanger.
-        /// </summary>
-        public override void Insert2DRep(ViewMan2D viewMan)
-        {
-            try
-            {
-                // insert only into viewmen of the same view specificity
-                if ((viewMan.PrefersViewSpecific && !this.IsViewSpecific)
-                        ||
-                (!viewMan.PrefersViewSpecific && this.IsViewSpecific)
-                )
-                    return;
-
-                // The layer is drawn from its parent detail element. Without a parent nothing is
-                // inserted.
-                PsiDetailElement PsiDetElem = PsiDetailElement.GetParentFromPlotElement(this);
-                if (PsiDetElem == null) return; // element currently without parent
-
-                // get associated FemPlot object
-                DraraLio.Fem2DHeat.Plot.PlotElementList femPlot = PsiDetElem.GetFemPlot();
-                // Without an FEM plot nothing is drawn.
-                if (femPlot != null)
-                {
-                    V2DPsiThermProperties propsPsi = new V2DPsiThermProperties();
-                    propsPsi.elementScale = PsiDetElem.PsiProps.GetElementScale();
-                    propsPsi.drawFEMElements = false;
-                    propsPsi.drawFillColor = false;
-                    propsPsi.fillColorTrans = 1.0;
-                    propsPsi.drawIsotherms = true;
-
-                    V2DPsiTherm psiElement = new V2DPsiTherm(femPlot, propsPsi, V2DObjectBehaviorFlags.Snapable);
-                    viewMan.InsertV2DObject(this, psiElement);
-                }
-            }
-            catch (System.Exception ex)
-            {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
-            }
-        }
-
-        public override void Insert3DRep(ViewMan3D viewMan)
-        {
-        }
-
-        /// <summary>
-        /// Forwards the request to its parent detail.
-        /// </summary>
-        public override Poly2 GetPoly2D(ViewMan2D viewMan)
-        {
-            PsiDetailElement PsiDetElem = base.Parent as PsiDetailElement;
-            if (PsiDetElem == null) return null;
-            return PsiDetElem.GetPoly2D(viewMan);
+            InsertPsiTherm(viewMan, PsiDetElem, PsiDetElem.GetFemPlot(), false);
         }
 
         public override object CloneUndo()
         {
             return new PsiIsoElement(this);
-        }
-
-        public override IList PreparePageDialog(CyDialogPageArgs args)
-        {
-            if (args.PageDialog == null) return (null);
-
-            args.PageDialog.Text = ResourceHelper.GetString("undopsimod");
-            return AddDialogPages(args);
-        }
-
-        public override void GetObjectData(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
-        {
-            base.ObjectVersion = 1;
-            base.GetObjectData(info, context);
         }
 
         #endregion

@@ -12,7 +12,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 	/// texts, the temperature step between texts and the number of texts for the heat flow scale.
 	/// </summary>
 	[Serializable]
-	public class ColorBarProperties : AECProperties, ICloneable, ISerializable, ICyDialogPageProvider, ICyDialogDefaultsProvider
+	public class ColorBarProperties : PsiThermProperties
 	{
 		#region fields
 
@@ -101,8 +101,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
 		#region methods
 
-		private void Copy(ColorBarProperties source)
+		protected override void Copy(PsiThermProperties properties)
 		{
+			ColorBarProperties source = (ColorBarProperties)properties;
 			width = source.width;
 			height = source.height;
 			textHeight = source.textHeight;
@@ -125,87 +126,34 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 			return new ColorBarProperties(this);
 		}
 
-		public override void CopyValuesTo(CyDialogData destination)
-		{
-			if (destination == null)
-			{
-				throw new BaseArgumentNullException("destination");
-			}
-			if (destination == this)
-			{
-				return;
-			}
-			ColorBarProperties dest = destination as ColorBarProperties;
-			if (dest == null)
-			{
-				throw new BaseArgumentException("destination must be castable into a ColorBarProperties", "destination");
-			}
-			base.CopyValuesTo(destination);
-			dest.Copy(this);
-		}
-
 		#endregion methods
-
-		#region ICyDialogPageProvider Member
-
-		public bool AddDialogPages(CyDialogPageArgs args)
-		{
-			AddDialogPagesEventArgs eventargs = new AddDialogPagesEventArgs(args);
-			FireAddingDialogPages(eventargs);
-			FireAddedDialogPages(eventargs);
-			return true;
-		}
-
-		#endregion ICyDialogPageProvider Member
 
 		#region ICyDialogDefaultsProvider Member
 
-		public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
+		/// <summary>
+		/// Reads the values from the category.
+		/// </summary>
+		protected override void ReadConfig(CyConfigCategory configCategory)
 		{
-			try
-			{
-				CyConfigCategory configCategory = eventArgs.ConfigCategory;
-				if (configCategory == null)
-				{
-					return false;
-				}
-				Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "Width", ref width);
-				Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "Height", ref height);
-				Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "TextHeight", ref textHeight);
-				Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "TextStepKelvin", ref textStepKelvin);
-				int cnt = (int)textCntStepFlow;
-				Utils.PsiThermUtils.GetConfigValueInt(configCategory, "TextCntStepFlow", ref cnt);
-				textCntStepFlow = cnt;
-				return true;
-			}
-			catch (Exception exception)
-			{
-				Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return false;
-			}
+			Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "Width", ref width);
+			Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "Height", ref height);
+			Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "TextHeight", ref textHeight);
+			Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "TextStepKelvin", ref textStepKelvin);
+			int cnt = (int)textCntStepFlow;
+			Utils.PsiThermUtils.GetConfigValueInt(configCategory, "TextCntStepFlow", ref cnt);
+			textCntStepFlow = cnt;
 		}
 
-		public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
+		/// <summary>
+		/// Writes the same values into the category.
+		/// </summary>
+		protected override void WriteConfig(CyConfigCategory configCategory)
 		{
-			try
-			{
-				CyConfigCategory configCategory = eventArgs.ConfigCategory;
-				if (configCategory == null)
-				{
-					return false;
-				}
-				Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "Width", width);
-				Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "Height", height);
-				Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "TextHeight", textHeight);
-				Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "TextStepKelvin", textStepKelvin);
-				Utils.PsiThermUtils.SetConfigValueInt(configCategory, "TextCntStepFlow", (int)textCntStepFlow);
-				return true;
-			}
-			catch (Exception exception)
-			{
-				Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return false;
-			}
+			Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "Width", width);
+			Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "Height", height);
+			Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "TextHeight", textHeight);
+			Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "TextStepKelvin", textStepKelvin);
+			Utils.PsiThermUtils.SetConfigValueInt(configCategory, "TextCntStepFlow", (int)textCntStepFlow);
 		}
 
 		#endregion ICyDialogDefaultsProvider Member

@@ -1,9 +1,5 @@
 using System;
 using System.Runtime.Serialization;
-using Torvolio.CaltaRa.Elements;
-using Torvolio.CyGUI.Base;
-using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.Configuration;
 
 namespace Brivelin.PlugIns.PsiTherm.Elements.MaterialLegend
 {
@@ -12,18 +8,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.MaterialLegend
 	/// the distance between two rows.
 	/// </summary>
 	[Serializable]
-	public class MaterialLegendProperties : AECProperties, ICloneable, ISerializable, ICyDialogPageProvider, ICyDialogDefaultsProvider
+	public class MaterialLegendProperties : PsiLegendProperties
 	{
-		#region fields
-
-		private double textHeight = 0.05;
-
-		private double symbolWidth = 0.1;
-
-		private double rowDistance = 0.08;
-
-		#endregion fields
-
 		#region ctor
 
 		public MaterialLegendProperties(Type baseObjectType, int subType)
@@ -34,150 +20,18 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.MaterialLegend
 		public MaterialLegendProperties(MaterialLegendProperties source)
 			: base(source)
 		{
-			Copy(source);
 		}
 
 		protected MaterialLegendProperties(SerializationInfo info, StreamingContext context)
 			: base(info, context)
 		{
-			try
-			{
-				textHeight = info.GetDouble("TextHeight");
-				symbolWidth = info.GetDouble("SymbolWidth");
-				rowDistance = info.GetDouble("RowDistance");
-			}
-			catch
-			{
-				//Default is assigned if no data was stored.
-			}
 		}
 
 		#endregion ctor
-
-		#region properties
-
-		/// <summary>Height of the legend texts.</summary>
-		public double TextHeight
-		{
-			get { return textHeight; }
-			set { textHeight = value; }
-		}
-
-		/// <summary>Width of the symbol in front of each text.</summary>
-		public double SymbolWidth
-		{
-			get { return symbolWidth; }
-			set { symbolWidth = value; }
-		}
-
-		/// <summary>Distance between two rows.</summary>
-		public double RowDistance
-		{
-			get { return rowDistance; }
-			set { rowDistance = value; }
-		}
-
-		#endregion properties
-
-		#region methods
-
-		private void Copy(MaterialLegendProperties source)
-		{
-			textHeight = source.textHeight;
-			symbolWidth = source.symbolWidth;
-			rowDistance = source.rowDistance;
-		}
-
-		public override void GetObjectData(SerializationInfo info, StreamingContext context)
-		{
-			base.GetObjectData(info, context);
-			info.AddValue("TextHeight", textHeight);
-			info.AddValue("SymbolWidth", symbolWidth);
-			info.AddValue("RowDistance", rowDistance);
-		}
 
 		public override object Clone()
 		{
 			return new MaterialLegendProperties(this);
 		}
-
-		public override void CopyValuesTo(CyDialogData destination)
-		{
-			if (destination == null)
-			{
-				throw new BaseArgumentNullException("destination");
-			}
-			if (destination == this)
-			{
-				return;
-			}
-			MaterialLegendProperties dest = destination as MaterialLegendProperties;
-			if (dest == null)
-			{
-				throw new BaseArgumentException("destination must be castable into a MaterialLegendProperties", "destination");
-			}
-			base.CopyValuesTo(destination);
-			dest.Copy(this);
-		}
-
-		#endregion methods
-
-		#region ICyDialogPageProvider Member
-
-		public bool AddDialogPages(CyDialogPageArgs args)
-		{
-			AddDialogPagesEventArgs eventargs = new AddDialogPagesEventArgs(args);
-			FireAddingDialogPages(eventargs);
-			FireAddedDialogPages(eventargs);
-			return true;
-		}
-
-		#endregion ICyDialogPageProvider Member
-
-		#region ICyDialogDefaultsProvider Member
-
-		public bool ReadDefaults(CyDialogDefaultsEventArgs eventArgs)
-		{
-			try
-			{
-				CyConfigCategory configCategory = eventArgs.ConfigCategory;
-				if (configCategory == null)
-				{
-					return false;
-				}
-				Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "TextHeight", ref textHeight);
-				Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "SymbolWidth", ref symbolWidth);
-				Utils.PsiThermUtils.GetConfigValueDouble(configCategory, "RowDistance", ref rowDistance);
-				return true;
-			}
-			catch (Exception exception)
-			{
-				Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return false;
-			}
-		}
-
-		public bool WriteDefaults(CyDialogDefaultsEventArgs eventArgs)
-		{
-			try
-			{
-				CyConfigCategory configCategory = eventArgs.ConfigCategory;
-				if (configCategory == null)
-				{
-					return false;
-				}
-				Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "TextHeight", textHeight);
-				Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "SymbolWidth", symbolWidth);
-				Utils.PsiThermUtils.SetConfigValueDouble(configCategory, "RowDistance", rowDistance);
-				return true;
-			}
-			catch (Exception exception)
-			{
-				Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return false;
-			}
-		}
-
-		#endregion ICyDialogDefaultsProvider Member
 	}
 }

@@ -11,10 +11,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Pages
 	/// Dialog page of a thermal bridge detail: its position lettering, the calculation settings
 	/// and how the results are drawn.
 	/// </summary>
-	public class PsiDetailPage : CyUserDialogPage
+	public class PsiDetailPage : PsiDialogPage
 	{
-		private System.ComponentModel.IContainer components = null;
-
 		private UltraGroupBox groupPosition;
 		private TextBox txtPosNum;
 		private TextBox txtPosName;
@@ -43,90 +41,55 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Pages
 			InitializeComponent();
 		}
 
-		/// <summary>
-		/// updates the data with the dialog data
-		/// </summary>
-		/// <param name="updateDialogData">true if dialog data is to be updated</param>
-		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
+		protected override bool ExchangeData(bool updateDialogData)
 		{
-			try
+			PsiDetailProperties props = Data as PsiDetailProperties;
+			if (props == null)
 			{
-				if (updatingDialogData)
-				{
-					return UpdateDialogDataResult.NoOperation;
-				}
-
-				PsiDetailProperties props = Data as PsiDetailProperties;
-				if (props == null)
-				{
-					return UpdateDialogDataResult.NoOperation;
-				}
-
-				UpdateDialogDataResult result;
-				updatingDialogData = true;
-				if (!updateDialogData)
-				{
-					txtPosNum.Text = props.GenePosNum;
-					txtPosName.Text = props.GenePosName1;
-					numLength.Value = props.GeneLength;
-					chkMultiTemp.Checked = props.CalcWithMultiTemp;
-					chkCheckConvergence.Checked = props.CalcCheckConvergence;
-					chkAutoRefine.Checked = props.CalcWithAutoRefine;
-					numLimitConvergence.Value = props.CalcLimitConvergence;
-					chkTopologyOptimization.Checked = props.CalcAdaptiveTopologyOptimization;
-					numIsoStep.Value = props.DrawIsoStepDistance;
-					chkIsoLettering.Checked = props.DrawIsoWithLettering;
-					chkFreeIso1.Checked = props.DrawFreeIsoWith[0];
-					numFreeIso1.Value = props.DrawFreeIsoTemp[0];
-					chkFreeIso2.Checked = props.DrawFreeIsoWith[1];
-					numFreeIso2.Value = props.DrawFreeIsoTemp[1];
-					numHeatFlowSteps.Value = props.DrawHeatFlowIsoStepCount;
-					numArrowGridDist.Value = props.DrawHeatFlowArrowGridDist;
-					numArrowMaxLen.Value = props.DrawHeatFlowArrowMaxLen;
-					result = UpdateDialogDataResult.DialogUpdated;
-				}
-				else
-				{
-					props.GenePosNum = txtPosNum.Text;
-					props.GenePosName1 = txtPosName.Text;
-					props.GeneLength = numLength.Value;
-					props.CalcWithMultiTemp = chkMultiTemp.Checked;
-					props.CalcCheckConvergence = chkCheckConvergence.Checked;
-					props.CalcWithAutoRefine = chkAutoRefine.Checked;
-					props.CalcLimitConvergence = numLimitConvergence.Value;
-					props.CalcAdaptiveTopologyOptimization = chkTopologyOptimization.Checked;
-					props.DrawIsoStepDistance = numIsoStep.Value;
-					props.DrawIsoWithLettering = chkIsoLettering.Checked;
-					props.DrawFreeIsoWith[0] = chkFreeIso1.Checked;
-					props.DrawFreeIsoTemp[0] = numFreeIso1.Value;
-					props.DrawFreeIsoWith[1] = chkFreeIso2.Checked;
-					props.DrawFreeIsoTemp[1] = numFreeIso2.Value;
-					props.DrawHeatFlowIsoStepCount = (int)Math.Round(numHeatFlowSteps.Value);
-					props.DrawHeatFlowArrowGridDist = numArrowGridDist.Value;
-					props.DrawHeatFlowArrowMaxLen = numArrowMaxLen.Value;
-					result = UpdateDialogDataResult.DataValidated;
-				}
-				updatingDialogData = false;
-				return result;
+				return false;
 			}
-			catch (Exception ex)
+
+			if (!updateDialogData)
 			{
-				updatingDialogData = false;
-				Logging.Log(this, ex.StackTrace, LoggingType.Error);
-				return UpdateDialogDataResult.NoOperation;
+				txtPosNum.Text = props.GenePosNum;
+				txtPosName.Text = props.GenePosName1;
+				numLength.Value = props.GeneLength;
+				chkMultiTemp.Checked = props.CalcWithMultiTemp;
+				chkCheckConvergence.Checked = props.CalcCheckConvergence;
+				chkAutoRefine.Checked = props.CalcWithAutoRefine;
+				numLimitConvergence.Value = props.CalcLimitConvergence;
+				chkTopologyOptimization.Checked = props.CalcAdaptiveTopologyOptimization;
+				numIsoStep.Value = props.DrawIsoStepDistance;
+				chkIsoLettering.Checked = props.DrawIsoWithLettering;
+				chkFreeIso1.Checked = props.DrawFreeIsoWith[0];
+				numFreeIso1.Value = props.DrawFreeIsoTemp[0];
+				chkFreeIso2.Checked = props.DrawFreeIsoWith[1];
+				numFreeIso2.Value = props.DrawFreeIsoTemp[1];
+				numHeatFlowSteps.Value = props.DrawHeatFlowIsoStepCount;
+				numArrowGridDist.Value = props.DrawHeatFlowArrowGridDist;
+				numArrowMaxLen.Value = props.DrawHeatFlowArrowMaxLen;
 			}
-		}
-
-		/// <summary>
-		/// Clean up any resources being used.
-		/// </summary>
-		protected override void Dispose(bool disposing)
-		{
-			if (disposing && components != null)
+			else
 			{
-				components.Dispose();
+				props.GenePosNum = txtPosNum.Text;
+				props.GenePosName1 = txtPosName.Text;
+				props.GeneLength = numLength.Value;
+				props.CalcWithMultiTemp = chkMultiTemp.Checked;
+				props.CalcCheckConvergence = chkCheckConvergence.Checked;
+				props.CalcWithAutoRefine = chkAutoRefine.Checked;
+				props.CalcLimitConvergence = numLimitConvergence.Value;
+				props.CalcAdaptiveTopologyOptimization = chkTopologyOptimization.Checked;
+				props.DrawIsoStepDistance = numIsoStep.Value;
+				props.DrawIsoWithLettering = chkIsoLettering.Checked;
+				props.DrawFreeIsoWith[0] = chkFreeIso1.Checked;
+				props.DrawFreeIsoTemp[0] = numFreeIso1.Value;
+				props.DrawFreeIsoWith[1] = chkFreeIso2.Checked;
+				props.DrawFreeIsoTemp[1] = numFreeIso2.Value;
+				props.DrawHeatFlowIsoStepCount = (int)Math.Round(numHeatFlowSteps.Value);
+				props.DrawHeatFlowArrowGridDist = numArrowGridDist.Value;
+				props.DrawHeatFlowArrowMaxLen = numArrowMaxLen.Value;
 			}
-			base.Dispose(disposing);
+			return true;
 		}
 
 		private static NumericEditor CreateEditor(Control parent, int y, double min, double max, int decimals, NumericValueType type)

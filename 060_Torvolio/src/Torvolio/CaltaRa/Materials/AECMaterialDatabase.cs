@@ -206,14 +206,18 @@ namespace Torvolio.CaltaRa.Materials
         }
 
         /// <summary>
-        ///     Writes the materials into the configuration file.
+        ///     Writes the database and copies its configuration file to the file.
         /// </summary>
         internal bool ExportUserMaterials(string fileName)
         {
-            CyConfig config = new CyConfig(fileName);
-            config.Categories.Clear();
-            WriteCategories(config.Categories, root);
-            return config.PersistChanges();
+            WriteDatabase();
+            string path = Path.Combine(PrilaZo.GlobalConfig.AppCulturePath, ResourceHelper.GetString("strMaterialDatabaseFileName") + CyConfig.DefaultConfigExtension);
+            CyConfig databaseConfig = File.Exists(path) ? new CyConfig(path)
+                : new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.LocalUserAppData);
+            if (!File.Exists(databaseConfig.Path))
+                return false;
+            File.Copy(databaseConfig.Path, fileName, true);
+            return true;
         }
 
         /// <summary>
