@@ -134,6 +134,9 @@ namespace Torvolio.CaltaRa.Model
 			if (args == null)
 				return false;
 
+			AddDialogPagesEventArgs eventArgs = new AddDialogPagesEventArgs(args);
+			FireAddingDialogPages(eventArgs);
+
 			ApartmentPropertiesPage apartmentPage = new ApartmentPropertiesPage();
 			apartmentPage.Text = ResourceHelper.GetString("strApartmentSingular");
 			apartmentPage.SetDataReference(this);
@@ -142,6 +145,9 @@ namespace Torvolio.CaltaRa.Model
 				args.ParentPageNode.PageNodes.Add(apartmentPage);
 			else
 				args.PageContainer.PageNodes.Add(apartmentPage);
+
+			// Plug-ins add their pages of an apartment (the quantities plug-in's living-area page).
+			FireAddedDialogPages(eventArgs);
 			return true;
 		}
 
