@@ -54,7 +54,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			}
 		}
 
-		private static ForeignRegion Layer(Document doc, LR mesh, double x0, double x1, double lambda, eSuperEleMeshDensity density)
+		private static ForeignRegion Layer(Document doc, LR mesh, double x0, double x1, double lambda, eSuperEleMeshDensity density, double y0 = 0.0, double y1 = 1.0)
 		{
 			SuperElementBaseProperties props = new SuperElementBaseProperties(typeof(SuperElementPoly), 0);
 			props.IsOrthotropic = true;
@@ -62,10 +62,10 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			props.LambdaY = lambda;
 			props.MeshDensity = density;
 			Poly2 poly = new Poly2();
-			poly.AddPoint(new Vector2(x0, 0.0));
-			poly.AddPoint(new Vector2(x1, 0.0));
-			poly.AddPoint(new Vector2(x1, 1.0));
-			poly.AddPoint(new Vector2(x0, 1.0));
+			poly.AddPoint(new Vector2(x0, y0));
+			poly.AddPoint(new Vector2(x1, y0));
+			poly.AddPoint(new Vector2(x1, y1));
+			poly.AddPoint(new Vector2(x0, y1));
 			SuperElementPoly area = new SuperElementPoly(doc, false, new Poly3(poly), new Filled2DProperties(typeof(SuperElementPoly), 0, Filled2DType.Poly), props);
 			Poly2ExList contours = new Poly2ExList();
 			contours.Add(new Poly2Ex(poly));
@@ -92,6 +92,33 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 
 			Assert.True(heat.ExternStep005_Solve());
 			Assert.Equal(25.0 / (0.13 + 0.2 / 1.0 + 0.17 / 0.04 + 0.04), heat.HeatFlowPerMeter, 6);
+		}
+
+		/// <summary>A slab 1E-08 higher than ten grid rows (its grid leaves a row of flat cells) under a wall with
+		/// a plaster strip, whose coarse cells meet insulation of other grids on two sides (a piece split again by a
+		/// later border connector): the joined, refined net links no edge to an element it replaced.</summary>
+		[Fact]
+		public void JoinedNetLinksOnlyItsOwnEdges()
+		{
+			Document doc = new Document();
+			PsiDetailElement detail = new PsiDetailElement(doc, new Filled2DProperties(typeof(PsiDetailElement), 0, Filled2DType.Poly),
+				new PsiDetailProperties(typeof(PsiDetailElement), 0));
+			FemMesh2D mesh = new FemMesh2D(detail);
+			mesh.Edges.Add(Layer(doc, mesh, -0.31, 0.0, 2.3, eSuperEleMeshDensity.middle, -0.30000001, -0.1));
+			mesh.Edges.Add(Layer(doc, mesh, -0.31, -0.01, 0.5, eSuperEleMeshDensity.middle, -0.1, 1.0));
+			mesh.Edges.Add(Layer(doc, mesh, -0.01, 0.0, 0.7, eSuperEleMeshDensity.gross, -0.1, 1.0));
+			mesh.Edges.Add(Layer(doc, mesh, 0.0, 0.02, 0.04, eSuperEleMeshDensity.gross, -0.05, 0.0));
+			mesh.Edges.Add(Layer(doc, mesh, 0.0, 1.0, 0.04, eSuperEleMeshDensity.middle, -0.1, -0.05));
+			Assert.True(mesh.ValidateMaterials());
+
+			mesh.GenerateNet();
+
+			HashSet<WM> net = new HashSet<WM>();
+			foreach (KM element in mesh.ij)
+			{
+				net.UnionWith(element.hm);
+			}
+			Assert.DoesNotContain(net, edge => edge.hf != null && !net.Contains(edge.hf));
 		}
 	}
 }

@@ -29,7 +29,8 @@ Public Class C1AssistentTests
     ''' their folder (no licence: the program is the demo, so PsiTherm skips its lock check as the demo does): the
     ''' assistant's catalogue tool opens the area picker, "Keller" opens the builder, whose first template (psi value)
     ''' builds the detail in a new PsiTherm detail view: its material areas, the outside, two inside and the ground
-    ''' boundary and two U value sections.</summary>
+    ''' boundary and two U value sections; the builder's calculation runs in its protocol window and the detail is
+    ''' calculated.</summary>
     <Fact>
     Public Sub CatalogueToolBuildsTheFirstBasementDetailInAPsiThermView()
         Dim failure As Exception = Nothing
@@ -84,12 +85,14 @@ Public Class C1AssistentTests
                         f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_Keller"), Button).PerformClick))
                         stage = 1
                     ElseIf stage = 1 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
-                        CType(Find(f, "Auswahl_Berechnung_Starten"), CheckBox).Checked = False
+                        CType(Find(f, "Auswahl_Berechnung_Starten"), CheckBox).Checked = True
                         CType(Find(f, "Auswahl_Vorlage"), ComboBox).SelectedIndex = 0
                         f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_WB_erstellen"), Button).PerformClick))
                         stage = 2
                     ElseIf stage = 2 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
                         f.Close()
+                    ElseIf f.Name = "PsiThermCalcProtocol" Then
+                        ' the calculation runs in it, it closes itself
                     Else
                         ' the first show's boxes (plug-ins that failed to load, expired trials)
                         Dim ok = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "OK")
@@ -100,9 +103,14 @@ Public Class C1AssistentTests
             Try
                 window.Show()
                 System.Windows.Forms.Application.DoEvents()
-                ' The material database holds the supplement 2 materials the templates name.
-                For Each name In {"Putz", "Mauerwerk Typ 1", "Estrich", "Dämmung", "Stahlbeton", "Erdreich", "unberuecksichtigt"}
-                    AECManager.MaterialDatabase.Root.Materials.Add(New AECMaterial("Beiblatt 2 - " & name))
+                ' The material database holds the supplement 2 materials the templates name, with their conductivities.
+                Dim config As New Torvolio.PrilaZo.Configuration.CyConfig("Beiblatt2Materials", False)
+                For Each m In {("Putz", 0.7), ("Mauerwerk Typ 1", 0.5), ("Estrich", 1.4), ("Dämmung", 0.04), ("Stahlbeton", 2.3), ("Erdreich", 2.0), ("unberuecksichtigt", 1.0)}
+                    Dim cat = config.Categories("Beiblatt 2 - " & m.Item1, True)
+                    cat.Options("ThermalConductivity", True).Value = m.Item2
+                    Dim material As New AECMaterial("Beiblatt 2 - " & m.Item1)
+                    material.ReadFromConfig(cat)
+                    AECManager.MaterialDatabase.Root.Materials.Add(material)
                 Next
                 Dim toolbars = window.Controls.OfType(Of UltraToolbarsDockArea)().First().ToolbarsManager
                 Dim category = toolbars.Toolbars("PlugIn").Tools.Cast(Of ToolBase)().Single(Function(t) t.SharedProps.Caption = "Dynamischer Wärmebrückenkatalog")
@@ -122,6 +130,7 @@ Public Class C1AssistentTests
             Assert.Equal(11, objects.OfType(Of SuperElementPoly)().Count())
             Assert.Equal(4, objects.OfType(Of BoundaryElement)().Count())
             Assert.Equal(2, objects.OfType(Of UValueSectionElement)().Count())
+            Assert.True(detail.IsCalculated())
         End Using
     End Sub
 End Class

@@ -896,8 +896,8 @@ namespace A
 					}
 				}
 				// When the cell was already split by an earlier connector, its replacement is
-				// searched among the pieces created so far with the same hr and hq. No match sets
-				// failed.
+				// searched among the pieces created so far (a piece split again leaves them) with
+				// the same hr and hq. No match sets failed.
 				if (this.ij.IndexOf(element) < 0)
 				{
 					WM match = null;
@@ -935,6 +935,7 @@ namespace A
 					if (parts.Count > 1)
 					{
 						created.AddRange(parts);
+						created.Remove(element);
 						int index = this.ij.IndexOf(element);
 						if (index >= 0)
 						{

@@ -67,8 +67,9 @@ namespace Brivelin.PlugIns.PsiTherm.Calculation
 
 		/// <summary>
 		/// Every area that is not a hole needs a conductivity. Each area is then meshed on its own
-		/// with the element size of its material; false when an area has no conductivity or no
-		/// element comes out.
+		/// with the element size of its material; cells without area (a grid row that the contour
+		/// snap flattened) are dropped, as splitting them would pair edges twice. False when an
+		/// area has no conductivity or no element comes out.
 		/// </summary>
 		public bool ValidateMaterials()
 		{
@@ -94,6 +95,7 @@ namespace Brivelin.PlugIns.PsiTherm.Calculation
 				region.CreateEdges(ij);
 				region.ConnectEdges();
 			}
+			asw();
 			K();
 			return ij.Count > 0;
 		}

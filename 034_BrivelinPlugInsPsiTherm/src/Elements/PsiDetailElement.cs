@@ -1229,7 +1229,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 						{
 							return false;
 						}
-						if (Math.Abs(ResultsPsiCalc.TotalHeatFlowBase) > 0.001)
+						// The totals are set by the convergence check; a run without it leaves its boundary flows.
+						if (Math.Abs(ResultsPsiCalc.TotalHeatFlowBase) > 0.001 || ResultsPsiCalc.BoundaryListPsiValues.Count > 0)
 						{
 							return true;
 						}
@@ -1245,7 +1246,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					{
 						return false;
 					}
-					if (Math.Abs(ResultsFValCalc.TotalHeatFlowBase) > 0.001)
+					if (Math.Abs(ResultsFValCalc.TotalHeatFlowBase) > 0.001 || ResultsFValCalc.BoundaryListFValues.Count > 0)
 					{
 						return true;
 					}
