@@ -8,7 +8,6 @@ using Torvolio.CyCore.Measurement;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyVisu.Mouse;
 
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Ceiling;
@@ -23,7 +22,6 @@ using Torvolio.CaltaRa.Elements.Floor;
 using Torvolio.CaltaRa.Elements.Railing;
 using Torvolio.CaltaRa.MultiMeasurement;
 
-using Torvolio.PrilaZo.Localization;
 
 using Torvolio.PlugIns.ConstructionalParts.Wall;
 using Torvolio.PlugIns.ConstructionalParts.Chimney;
@@ -31,7 +29,6 @@ using Torvolio.PlugIns.ConstructionalParts.Ceiling;
 using Torvolio.PlugIns.ConstructionalParts.Support;
 using Torvolio.PlugIns.ConstructionalParts.Foundation;
 using Torvolio.PlugIns.ConstructionalParts.Floor;
-using Torvolio.PlugIns.ConstructionalParts.Railing;
 
 using Torvolio.PlugIns.ConstructionalParts.Openings;
 using Torvolio.PlugIns.ConstructionalParts.OpeningConstruction;
@@ -51,7 +48,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
         {
             // Subscribed first, so the closing handler is in place even if a later registration
             // step throws.
-            plugInHost.ApplicationClosing += new ApplicationClosingEventHandler(PlugInHost_ApplicationClosing);
+            plugInHost.ApplicationClosing += new ApplicationClosingEventHandler(OnAuthorizationCancelled);
 
             // Main category shown in the Building ribbon tab. Its tools are collected below and
             // handed to the host in one CategoryAddTools call near the end.
@@ -66,8 +63,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 
             categoryData.CategoryPlugIn = this;
-            categoryData.CategoryAndToolsImageList = imagesToolsName;
-            categoryData.CategoryImageIndex = ImageCategory;
+            categoryData.CategoryAndToolsImageList = s_imageList;
+            categoryData.CategoryImageIndex = imgMainMenu;
             categoryData.CategoryName = Resources.Strings.CategoryName;
             categoryData.CategoryToolTipText = categoryData.CategoryName;
             categoryData.CategoryTools = new ToolsDataList();
@@ -76,7 +73,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolsData = new ToolsData(ResourceHelper.GetGuid("WallTool"));
             toolsData.ToolName = Resources.Strings.WallTool;
             toolsData.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            toolsData.ToolImageIndex = ImageWalls;
+            toolsData.ToolImageIndex = imgWallOuter;
             toolsData.ToolTipText = toolsData.ToolName;
             toolsData.SubOrHowTools = new ToolsDataList();
             categoryData.CategoryTools.Add(toolsData);
@@ -86,7 +83,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strWallOuter;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageWalls;
+            toolType.ToolImageIndex = imgWallOuter;
             // The number passed here is the sub-type index of BaseWall. It must match the index of
             // the BaseWallProperties and BaseLayoutProperties registered further down for the same
             // type, or the tool gets no property pages. Wall indices are 0 to 4 on BaseWall and 5
@@ -98,7 +95,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strWallCarryingInner;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageWallCarryingInner;
+            toolType.ToolImageIndex = imgWallCarryingInner;
             toolType.AttachToBaseObjectType(typeof(BaseWall), 1);
             toolsData.SubOrHowTools.Add(toolType);
 
@@ -106,7 +103,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strWallNotCarryingInner;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageWallNotCarryingInner;
+            toolType.ToolImageIndex = imgWallNotCarryingInner;
             toolType.AttachToBaseObjectType(typeof(BaseWall), 2);
             toolsData.SubOrHowTools.Add(toolType);
 
@@ -114,7 +111,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strWallLightWeight;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageWallLightWeight;
+            toolType.ToolImageIndex = imgWallLightWeight;
             toolType.AttachToBaseObjectType(typeof(BaseWall), 3);
             toolsData.SubOrHowTools.Add(toolType);
 
@@ -122,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strWallMoveable;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageWallMoveable;
+            toolType.ToolImageIndex = imgWallMoveable;
             toolType.AttachToBaseObjectType(typeof(BaseWall), 4);
             toolsData.SubOrHowTools.Add(toolType);
 
@@ -130,7 +127,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strWallDivideRoom;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageDivideRoomWall;
+            toolType.ToolImageIndex = imgWallDivideRoom;
             // Room-dividing walls use their own type but continue the wall index sequence with 5.
             // Several loops below skip this entry by ID so it gets fewer input modes.
             toolType.AttachToBaseObjectType(typeof(DivideRoomWall), 5);
@@ -144,8 +141,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xToolNumericActive.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xToolNumericActive.ToolName = Resources.Strings.strWallInputNumeric;
             xToolNumericActive.ToolTipText = xToolNumericActive.ToolName;
-            xToolNumericActive.ToolImageIndex = ImageDummy;
-            xToolNumericActive.ToolClickHandler += new ToolClickEventHandler(WallNumericActive_ToolClickHandler);
+            xToolNumericActive.ToolImageIndex = imgWallHow1;
+            xToolNumericActive.ToolClickHandler += new ToolClickEventHandler(StartWallChainVariant);
             // Adds the numeric-input toggle to every wall type except the room-dividing wall.
             // Because this loop runs before the how-mode loops, the toggle comes before the input
             // modes in each list.
@@ -180,8 +177,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xWallHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xWallHow1.ToolName = Resources.Strings.strMultiTwoPoints;
             xWallHow1.ToolTipText = xWallHow1.ToolName;
-            xWallHow1.ToolImageIndex = ImageDummy;
-            xWallHow1.ToolClickHandler += new ToolClickEventHandler(WallHow1_ToolClickHandler);
+            xWallHow1.ToolImageIndex = imgWallHow1;
+            xWallHow1.ToolClickHandler += new ToolClickEventHandler(StartWallChain);
             // Multi two-point mode goes to all six wall types, including the room-dividing wall.
             foreach (ToolsData tool in toolsData.SubOrHowTools)
             {
@@ -193,8 +190,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xWallHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xWallHow2.ToolName = Resources.Strings.strTwoPoints;
             xWallHow2.ToolTipText = xWallHow2.ToolName;
-            xWallHow2.ToolImageIndex = ImageWallModeTwoPoints;
-            xWallHow2.ToolClickHandler += new ToolClickEventHandler(WallHow2_ToolClickHandler);
+            xWallHow2.ToolImageIndex = imgWallHow2;
+            xWallHow2.ToolClickHandler += new ToolClickEventHandler(StartWallTwoPoints);
             // Two-point mode also goes to all six wall types, after multi two-point, which sets
             // their order in the list.
             foreach (ToolsData tool in toolsData.SubOrHowTools)
@@ -211,8 +208,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
                 xWallHow3.ToolType = ToolsData.TypeOfTool.SpecializedTool;
                 xWallHow3.ToolName = Resources.Strings.strWallHow3;
                 xWallHow3.ToolTipText = xWallHow3.ToolName;
-                xWallHow3.ToolImageIndex = ImageWallModePolygon;
-                xWallHow3.ToolClickHandler += new ToolClickEventHandler(WallHow3_ToolClickHandler);
+                xWallHow3.ToolImageIndex = imgWallHow3;
+                xWallHow3.ToolClickHandler += new ToolClickEventHandler(StartWallChainPrompting);
                 foreach (ToolsData tool in toolsData.SubOrHowTools)
                 {
                     // Excludes the room-dividing wall from this mode.
@@ -228,8 +225,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xWallHow4.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xWallHow4.ToolName = Resources.Strings.strWallHow4;
             xWallHow4.ToolTipText = xWallHow4.ToolName;
-            xWallHow4.ToolImageIndex = ImageWallModeRadius;
-            xWallHow4.ToolClickHandler += new ToolClickEventHandler(WallHow4_ToolClickHandler);
+            xWallHow4.ToolImageIndex = imgWallHow4;
+            xWallHow4.ToolClickHandler += new ToolClickEventHandler(StartWallTwoPointsVariant);
             // The radius mode is added to every wall type except the room-dividing wall, after all
             // the other modes.
             foreach (ToolsData tool in toolsData.SubOrHowTools)
@@ -268,7 +265,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData xBearerTools = new ToolsData(ResourceHelper.GetGuid("BearerTool"));
             xBearerTools.ToolName = Resources.Strings.strBearerTool;
             xBearerTools.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            xBearerTools.ToolImageIndex = ImageBearerTools;
+            xBearerTools.ToolImageIndex = imgBearerUnderBeam;
             xBearerTools.ToolTipText = xBearerTools.ToolName;
             xBearerTools.SubOrHowTools = new ToolsDataList();
             categoryData.CategoryTools.Add(xBearerTools);
@@ -277,7 +274,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strBearerUnderBeam;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageBearerTools;
+            toolType.ToolImageIndex = imgBearerUnderBeam;
             // Beam sub-type indices 7 and 8 continue after the wall range. They must match the
             // BaseWallProperties and BaseLayoutProperties registrations for BaseBearer.
             toolType.AttachToBaseObjectType(typeof(BaseBearer), 7);
@@ -287,7 +284,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolType.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             toolType.ToolName = Resources.Strings.strBearerUpstandBeam;
             toolType.ToolTipText = toolType.ToolName;
-            toolType.ToolImageIndex = ImageBeamUpstand;
+            toolType.ToolImageIndex = imgBearerUpstandBeam;
             toolType.AttachToBaseObjectType(typeof(BaseBearer), 8);
             xBearerTools.SubOrHowTools.Add(toolType);
 
@@ -295,8 +292,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xBeamHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xBeamHow1.ToolName = Resources.Strings.strMultiTwoPoints;
             xBeamHow1.ToolTipText = xBeamHow1.ToolName;
-            xBeamHow1.ToolImageIndex = ImageBearerTwoPoints;
-            xBeamHow1.ToolClickHandler += new ToolClickEventHandler(BearerHow1_ToolClickHandler);
+            xBeamHow1.ToolImageIndex = imgBearerHow1;
+            xBeamHow1.ToolClickHandler += new ToolClickEventHandler(toolNewBearer);
             // Both beam types share the same two how-mode instances, added in the same order.
             foreach (ToolsData tool in xBearerTools.SubOrHowTools)
             {
@@ -308,8 +305,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xBeamHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xBeamHow2.ToolName = Resources.Strings.strTwoPoints;
             xBeamHow2.ToolTipText = xBeamHow2.ToolName;
-            xBeamHow2.ToolImageIndex = ImageTwoPoints;
-            xBeamHow2.ToolClickHandler += new ToolClickEventHandler(BearerHow2_ToolClickHandler);
+            xBeamHow2.ToolImageIndex = imgBearerHow2;
+            xBeamHow2.ToolClickHandler += new ToolClickEventHandler(toolNewBearerAbsolute);
             foreach (ToolsData tool in xBearerTools.SubOrHowTools)
             {
                 if (tool.SubOrHowTools == null) tool.SubOrHowTools = new ToolsDataList();
@@ -333,7 +330,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData toolCeiling = new ToolsData(ResourceHelper.GetGuid("CeilingMultiTool"));
             toolCeiling.ToolName = Resources.Strings.strCeilingToolName;
             toolCeiling.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            toolCeiling.ToolImageIndex = ImageCeiling;
+            toolCeiling.ToolImageIndex = imgCeiling;
             toolCeiling.ToolTipText = toolCeiling.ToolName;
             toolCeiling.SubOrHowTools = new ToolsDataList();
             categoryData.CategoryTools.Add(toolCeiling);
@@ -341,7 +338,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData xCeilingTool = new ToolsData(ResourceHelper.GetGuid("CeilingTool"));
             xCeilingTool.ToolName = Resources.Strings.strCeilingToolName;
             xCeilingTool.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xCeilingTool.ToolImageIndex = ImageCeiling;
+            xCeilingTool.ToolImageIndex = imgCeiling;
             xCeilingTool.ToolTipText = xCeilingTool.ToolName;
             // Ceiling sub-type 0. It matches the BaseLayoutProperties registration for BaseCeiling
             // below.
@@ -353,16 +350,16 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xCeilingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xCeilingHow1.ToolName = Resources.Strings.strHowRect;
             xCeilingHow1.ToolTipText = xCeilingHow1.ToolName;
-            xCeilingHow1.ToolImageIndex = ImageHoleModeRect;
-            xCeilingHow1.ToolClickHandler += new ToolClickEventHandler(CeilingHowRect_ToolClickHandler);
+            xCeilingHow1.ToolImageIndex = imgDefaultHowRect;
+            xCeilingHow1.ToolClickHandler += new ToolClickEventHandler(StartCeilingRectangleTool);
             xCeilingTool.SubOrHowTools.Add(xCeilingHow1);
 
             ToolsData xCeilingHow2 = new ToolsData(ResourceHelper.GetGuid("CeilingHowPolygon"));
             xCeilingHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xCeilingHow2.ToolName = Resources.Strings.strHowPolygon;
             xCeilingHow2.ToolTipText = xCeilingHow2.ToolName;
-            xCeilingHow2.ToolImageIndex = ImageHoleModePolygon;
-            xCeilingHow2.ToolClickHandler += new ToolClickEventHandler(CeilingHowPolygon_ToolClickHandler);
+            xCeilingHow2.ToolImageIndex = imgDefaultHowPolygon;
+            xCeilingHow2.ToolClickHandler += new ToolClickEventHandler(StartCeilingPolygonTool);
             xCeilingTool.SubOrHowTools.Add(xCeilingHow2);
 
             plugInHost.RegisterBasePropertiesObject(new BaseCeilingProperties(false));
@@ -373,21 +370,21 @@ namespace Torvolio.PlugIns.ConstructionalParts
             #region toolbar
 
             // add toolbar
-            toolbarToolsData = new ToolbarToolsData(ApplicationToolbars.ViewZoom);
+            toolbarToolsData = new ToolbarToolsData(ApplicationToolbars.View);
             toolbarToolsData.ParentPlugIn = this;
-            toolbarToolsData.ToolbarToolsImageList = imagesToolsName;
+            toolbarToolsData.ToolbarToolsImageList = s_imageList;
 
             // Capacity of one matches the single button added.
             toolbarToolsData.ToolbarTools = new ToolsDataList(1);
             toolsData = new ToolsData(ResourceHelper.GetGuid("CeilingOnOff"));
             toolsData.ToolName = Resources.Strings.strCeilingOnOff;
             // StateObject makes this a toggle button rather than a one-shot command.
-            toolsData.ToolType = ToolsData.TypeOfTool.StateObject;
-            toolsData.ToolImageIndex = aecCeilingOn;
+            toolsData.ToolType = ToolsData.TypeOfTool.StateButton;
+            toolsData.ToolImageIndex = imgCeilingOnOff;
             // No tooltip text is set, and only the image is shown.
             toolsData.ToolTipText = "";
             toolsData.DisplayStyle = ToolsData.ToolStyle.ImageOnly;
-            toolsData.ToolClickHandler += new ToolClickEventHandler(CeilingOnOff_ToolClickHandler);
+            toolsData.ToolClickHandler += new ToolClickEventHandler(ToggleCeilingVisibility);
             toolbarToolsData.ToolbarTools.Add(toolsData);
             plugInHost.ToolbarAddTools(toolbarToolsData);
 
@@ -402,7 +399,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData toolSupport = new ToolsData(ResourceHelper.GetGuid("SupportTools"));
             toolSupport.ToolName = Resources.Strings.strSupportToolName;
             toolSupport.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            toolSupport.ToolImageIndex = ImageSupportElliptical;
+            toolSupport.ToolImageIndex = imgSupportRun;
             toolSupport.ToolTipText = toolSupport.ToolName;
             toolSupport.SubOrHowTools = new ToolsDataList();
             categoryData.CategoryTools.Add(toolSupport);
@@ -411,7 +408,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xSupportTool.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xSupportTool.ToolName = Resources.Strings.strSupportEllipticalToolName;
             xSupportTool.ToolTipText = xSupportTool.ToolName;
-            xSupportTool.ToolImageIndex = ImageSupportElliptical;
+            xSupportTool.ToolImageIndex = imgSupportRun;
             // Elliptical is index 1 and rectangular is index 0. The order they are added in sets
             // the display order, not the index.
             xSupportTool.AttachToBaseObjectType(typeof(BaseSupport), 1);
@@ -421,21 +418,21 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xSupportTool.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xSupportTool.ToolName = Resources.Strings.strSupportRectToolName;
             xSupportTool.ToolTipText = xSupportTool.ToolName;
-            xSupportTool.ToolImageIndex = ImageSupportRect;
+            xSupportTool.ToolImageIndex = imgSupportRect;
             xSupportTool.AttachToBaseObjectType(typeof(BaseSupport), 0);
             toolSupport.SubOrHowTools.Add(xSupportTool);
 
             // Support property pages are keyed by SupportType, not by the index used for
             // AttachToBaseObjectType.
-            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.elliptical));
-            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.rectangle));
+            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.Elliptical));
+            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.Rectangular));
 
             ToolsData xSupportHow1 = new ToolsData(ResourceHelper.GetGuid("SupportHowFree"));
             xSupportHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xSupportHow1.ToolName = Resources.Strings.strSupportHowFree;
             xSupportHow1.ToolTipText = xSupportHow1.ToolName;
-            xSupportHow1.ToolImageIndex = ImageHolModeFree;
-            xSupportHow1.ToolClickHandler += new ToolClickEventHandler(SupportHowFree_ToolClickHandler);
+            xSupportHow1.ToolImageIndex = imgDefaultHowFree;
+            xSupportHow1.ToolClickHandler += new ToolClickEventHandler(StartSupportTool);
             // The same free-placement mode is shared by both support types.
             foreach (ToolsData tool in toolSupport.SubOrHowTools)
             {
@@ -452,7 +449,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolsData = new ToolsData(ResourceHelper.GetGuid("ChimneyTool"));
             toolsData.ToolName = Resources.Strings.ChimneyTool;
             toolsData.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            toolsData.ToolImageIndex = ImageChimney;
+            toolsData.ToolImageIndex = imgChimney;
             toolsData.ToolTipText = toolsData.ToolName;
             toolsData.AttachToBaseObjectType(typeof(BaseChimney), 0);
             toolsData.SubOrHowTools = new ToolsDataList();
@@ -462,8 +459,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xChimney1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xChimney1.ToolName = Resources.Strings.strHowPlaceFree;
             xChimney1.ToolTipText = xChimney1.ToolName;
-            xChimney1.ToolImageIndex = ImageHolModeFree;
-            xChimney1.ToolClickHandler += new ToolClickEventHandler(ChimneyHow1_ToolClickHandler);
+            xChimney1.ToolImageIndex = imgDefaultHowFree;
+            xChimney1.ToolClickHandler += new ToolClickEventHandler(toolNewChimney);
             toolsData.SubOrHowTools.Add(xChimney1);
 
             plugInHost.RegisterBasePropertiesObject(new BaseChimneyProperties(false));
@@ -475,7 +472,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData toolWindow = new ToolsData(ResourceHelper.GetGuid("WindowTool"));
             toolWindow.ToolName = Resources.Strings.strWindowToolName;
             toolWindow.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            toolWindow.ToolImageIndex = ImageWindow;
+            toolWindow.ToolImageIndex = imgWindow;
             toolWindow.ToolTipText = toolWindow.ToolName;
             // The window group holds only the window-construction tool.
             toolWindow.SubOrHowTools = new ToolsDataList(2);
@@ -485,7 +482,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xWindowTool1.ToolName = Resources.Strings.strWindowConstructionToolName;
             xWindowTool1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xWindowTool1.ToolTipText = xWindowTool1.ToolName;
-            xWindowTool1.ToolImageIndex = ImageWindowConstruction;
+            xWindowTool1.ToolImageIndex = imgWindowConstruction;
             xWindowTool1.AttachToBaseObjectType(typeof(BaseWindowConstruction), 0);
             xWindowTool1.SubOrHowTools = new ToolsDataList(1);
             toolWindow.SubOrHowTools.Add(xWindowTool1);
@@ -494,8 +491,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xWindowHowConstructionFree.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xWindowHowConstructionFree.ToolName = Resources.Strings.strWindowHowFree;
             xWindowHowConstructionFree.ToolTipText = xWindowHowConstructionFree.ToolName;
-            xWindowHowConstructionFree.ToolImageIndex = ImageHolModeFree;
-            xWindowHowConstructionFree.ToolClickHandler += new ToolClickEventHandler(WindowConstruction_ToolClickHandler);
+            xWindowHowConstructionFree.ToolImageIndex = imgDefaultHowFree;
+            xWindowHowConstructionFree.ToolClickHandler += new ToolClickEventHandler(StartWindowConstructionTool);
             xWindowTool1.SubOrHowTools.Add(xWindowHowConstructionFree);
 
             plugInHost.RegisterBasePropertiesObject(new WindowConstructionProperties());
@@ -524,7 +521,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData toolDoor = new ToolsData(ResourceHelper.GetGuid("DoorTool"));
             toolDoor.ToolName = Resources.Strings.strDoorToolName;
             toolDoor.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            toolDoor.ToolImageIndex = ImageDoor;
+            toolDoor.ToolImageIndex = imgDoor;
             toolDoor.ToolTipText = toolDoor.ToolName;
             toolDoor.SubOrHowTools = new ToolsDataList();
             categoryData.CategoryTools.Add(toolDoor);
@@ -532,7 +529,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData xDoorTool = new ToolsData(ResourceHelper.GetGuid("DoorToolDefault"));
             xDoorTool.ToolName = Resources.Strings.strDoorToolName;
             xDoorTool.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xDoorTool.ToolImageIndex = ImageDoor;
+            xDoorTool.ToolImageIndex = imgDoor;
             xDoorTool.ToolTipText = xDoorTool.ToolName;
             xDoorTool.AttachToBaseObjectType(typeof(BaseDoor), 0);
             xDoorTool.SubOrHowTools = new ToolsDataList();
@@ -542,8 +539,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xDoorHowConstructionFree.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xDoorHowConstructionFree.ToolName = Resources.Strings.strHowPlaceFree;
             xDoorHowConstructionFree.ToolTipText = xDoorHowConstructionFree.ToolName;
-            xDoorHowConstructionFree.ToolImageIndex = ImageHolModeFree;
-            xDoorHowConstructionFree.ToolClickHandler += new ToolClickEventHandler(DoorConstruction_ToolClickHandler);
+            xDoorHowConstructionFree.ToolImageIndex = imgDefaultHowFree;
+            xDoorHowConstructionFree.ToolClickHandler += new ToolClickEventHandler(StartDoorTool);
             xDoorTool.SubOrHowTools.Add(xDoorHowConstructionFree);
 
             plugInHost.RegisterBasePropertiesObject(new BaseDoorProperties());
@@ -561,7 +558,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData toolHole = new ToolsData(ResourceHelper.GetGuid("HoleTools"));
             toolHole.ToolName = Resources.Strings.strHoleToolName;
             toolHole.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            toolHole.ToolImageIndex = ImageHole;
+            toolHole.ToolImageIndex = imgHoleWall;
             toolHole.ToolTipText = toolHole.ToolName;
             toolHole.SubOrHowTools = new ToolsDataList();
             categoryData.CategoryTools.Add(toolHole);
@@ -569,7 +566,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData xHoleTool = new ToolsData(ResourceHelper.GetGuid("HoleWallTool"));
             xHoleTool.ToolName = Resources.Strings.strHoleWallToolName;
             xHoleTool.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xHoleTool.ToolImageIndex = ImageHole;
+            xHoleTool.ToolImageIndex = imgHoleWall;
             xHoleTool.ToolTipText = xHoleTool.ToolName;
             // Wall holes are index 0 and ceiling holes are index 1. These match the HoleType.Wall
             // and HoleType.Ceiling registrations below.
@@ -579,46 +576,46 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xHoleTool = new ToolsData(ResourceHelper.GetGuid("HoleCeilingTool"));
             xHoleTool.ToolName = Resources.Strings.strHoleCeilingToolName;
             xHoleTool.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xHoleTool.ToolImageIndex = ImageCeilingHole;
+            xHoleTool.ToolImageIndex = imgHoleCeiling;
             xHoleTool.ToolTipText = xHoleTool.ToolName;
             xHoleTool.AttachToBaseObjectType(typeof(BaseHole), 1);
             toolHole.SubOrHowTools.Add(xHoleTool);
 
             // how tools
-            ToolsData xHoleConstructionFree = new ToolsData(this.ResourceHelper.GetGuid("HoleHowFree"));
+            ToolsData xHoleConstructionFree = new ToolsData(ResourceHelper.GetGuid("HoleHowFree"));
             xHoleConstructionFree.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xHoleConstructionFree.ToolName = Resources.Strings.strHoleHowFree;
             xHoleConstructionFree.ToolTipText = xHoleConstructionFree.ToolName;
-            xHoleConstructionFree.ToolImageIndex = ImageHolModeFree;
-            xHoleConstructionFree.ToolClickHandler += new ToolClickEventHandler(HoleConstruction_ToolClickHandler);
+            xHoleConstructionFree.ToolImageIndex = imgDefaultHowFree;
+            xHoleConstructionFree.ToolClickHandler += new ToolClickEventHandler(StartHoleTool);
 
-            ToolsData xHoleConstructionRect = new ToolsData(this.ResourceHelper.GetGuid("HoleHowRect"));
+            ToolsData xHoleConstructionRect = new ToolsData(ResourceHelper.GetGuid("HoleHowRect"));
             xHoleConstructionRect.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xHoleConstructionRect.ToolName = Resources.Strings.strHoleHowRect;
             xHoleConstructionRect.ToolTipText = xHoleConstructionRect.ToolName;
-            xHoleConstructionRect.ToolImageIndex = ImageHoleModeRect;
-            xHoleConstructionRect.ToolClickHandler += new ToolClickEventHandler(WindowConstructionRect_ToolClickHandler);
+            xHoleConstructionRect.ToolImageIndex = imgDefaultHowRect;
+            xHoleConstructionRect.ToolClickHandler += new ToolClickEventHandler(StartHoleRectangleTool);
 
-            ToolsData xHoleConstructionCircle = new ToolsData(this.ResourceHelper.GetGuid("HoleHowCircle"));
+            ToolsData xHoleConstructionCircle = new ToolsData(ResourceHelper.GetGuid("HoleHowCircle"));
             xHoleConstructionCircle.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xHoleConstructionCircle.ToolName = Resources.Strings.strHoleHowCircle;
             xHoleConstructionCircle.ToolTipText = xHoleConstructionCircle.ToolName;
-            xHoleConstructionCircle.ToolImageIndex = ImageHoleModeCircle;
-            xHoleConstructionCircle.ToolClickHandler += new ToolClickEventHandler(WindowConstructionCircle_ToolClickHandler);
+            xHoleConstructionCircle.ToolImageIndex = imgDefaultHowCircle;
+            xHoleConstructionCircle.ToolClickHandler += new ToolClickEventHandler(StartHoleCircleTool);
 
-            ToolsData xHoleConstructionPolygon = new ToolsData(this.ResourceHelper.GetGuid("HoleHowPolygon"));
+            ToolsData xHoleConstructionPolygon = new ToolsData(ResourceHelper.GetGuid("HoleHowPolygon"));
             xHoleConstructionPolygon.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xHoleConstructionPolygon.ToolName = Resources.Strings.strHoleHowPolygon;
             xHoleConstructionPolygon.ToolTipText = xHoleConstructionPolygon.ToolName;
-            xHoleConstructionPolygon.ToolImageIndex = ImageHoleModePolygon;
-            xHoleConstructionPolygon.ToolClickHandler += new ToolClickEventHandler(HoleConstructionPolygon_ToolClickHandler);
+            xHoleConstructionPolygon.ToolImageIndex = imgDefaultHowPolygon;
+            xHoleConstructionPolygon.ToolClickHandler += new ToolClickEventHandler(StartHolePolygonTool);
 
             // The cut-out is created here but added to the hole group only after the how-mode
             // loop, so it keeps just its own free-placement mode.
-            ToolsData xHoleConstructionCutOut = new ToolsData(this.ResourceHelper.GetGuid("CutOutTool"));
+            ToolsData xHoleConstructionCutOut = new ToolsData(ResourceHelper.GetGuid("CutOutTool"));
             xHoleConstructionCutOut.ToolName = Resources.Strings.strCutOutToolName;
             xHoleConstructionCutOut.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xHoleConstructionCutOut.ToolImageIndex = ImageHoleCutOut;
+            xHoleConstructionCutOut.ToolImageIndex = imgCutOut;
             xHoleConstructionCutOut.ToolTipText = xHoleConstructionCutOut.ToolName;
             xHoleConstructionCutOut.AttachToBaseObjectType(typeof(BaseCutOut), 0);
             xHoleConstructionCutOut.SubOrHowTools = new ToolsDataList();
@@ -627,8 +624,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xCutOutHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xCutOutHow1.ToolName = Resources.Strings.strHowPlaceFree;
             xCutOutHow1.ToolTipText = xCutOutHow1.ToolName;
-            xCutOutHow1.ToolImageIndex = ImageHolModeFree;
-            xCutOutHow1.ToolClickHandler += new ToolClickEventHandler(CutOutHowFree_ToolClickHandler);
+            xCutOutHow1.ToolImageIndex = imgDefaultHowFree;
+            xCutOutHow1.ToolClickHandler += new ToolClickEventHandler(toolNewCutOut);
             xHoleConstructionCutOut.SubOrHowTools.Add(xCutOutHow1);
 
             // add how tools
@@ -661,7 +658,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData toolFoundation = new ToolsData(ResourceHelper.GetGuid("FoundationMultiTool"));
             toolFoundation.ToolName = Resources.Strings.strFoundationToolName;
             toolFoundation.ToolType = ToolsData.TypeOfTool.SimpleToolObject;
-            toolFoundation.ToolImageIndex = ImageBaseSlabSolid;
+            toolFoundation.ToolImageIndex = imgStripFoundation16;
             toolFoundation.ToolTipText = toolFoundation.ToolName;
             toolFoundation.SubOrHowTools = new ToolsDataList();
             categoryData.CategoryTools.Add(toolFoundation);
@@ -671,7 +668,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             ToolsData xBaseFoundation = new ToolsData(ResourceHelper.GetGuid("FoundationToolData"));
             xBaseFoundation.ToolName = Resources.Strings.strSingeFoundation;
             xBaseFoundation.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xBaseFoundation.ToolImageIndex = ImageBaseSlabLine;
+            xBaseFoundation.ToolImageIndex = imgFoundation16;
             xBaseFoundation.ToolTipText = xBaseFoundation.ToolName;
             xBaseFoundation.SubOrHowTools = new ToolsDataList();
             toolFoundation.SubOrHowTools.Add(xBaseFoundation);
@@ -680,16 +677,16 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xFoundationHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xFoundationHow1.ToolName = Resources.Strings.strHowRect;
             xFoundationHow1.ToolTipText = xFoundationHow1.ToolName;
-            xFoundationHow1.ToolImageIndex = ImageHoleModeRect;
-            xFoundationHow1.ToolClickHandler += new ToolClickEventHandler(FoundationHowRect_ToolClickHandler);
+            xFoundationHow1.ToolImageIndex = imgDefaultHowRect;
+            xFoundationHow1.ToolClickHandler += new ToolClickEventHandler(toolNewFoundationRect);
             xBaseFoundation.SubOrHowTools.Add(xFoundationHow1);
 
             ToolsData xFoundationHow2 = new ToolsData(ResourceHelper.GetGuid("FoundationToolPoly"));
             xFoundationHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xFoundationHow2.ToolName = Resources.Strings.strHowPolygon;
             xFoundationHow2.ToolTipText = xFoundationHow2.ToolName;
-            xFoundationHow2.ToolImageIndex = ImageHoleModePolygon;
-            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(FoundationHowPolygon_ToolClickHandler);
+            xFoundationHow2.ToolImageIndex = imgDefaultHowPolygon;
+            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(toolNewFoundationPolygon);
             xBaseFoundation.SubOrHowTools.Add(xFoundationHow2);
 
             // The variable is reused for each circle mode. Each assignment makes a new ToolsData
@@ -698,30 +695,30 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xFoundationHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xFoundationHow2.ToolName = Resources.Strings.CircleTwoPointsRadius;
             xFoundationHow2.ToolTipText = xFoundationHow2.ToolName;
-            xFoundationHow2.ToolImageIndex = ImageFoundationCircleTwoPointsRadius;
-            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(FoundationCircleTwoPointsRadius_ToolClickHandler);
+            xFoundationHow2.ToolImageIndex = imgCircleCenterRadius;
+            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(toolNewSimpleCircle);
             xBaseFoundation.SubOrHowTools.Add(xFoundationHow2);
 
             xFoundationHow2 = new ToolsData(ResourceHelper.GetGuid("FoundationCircleTwoPointsDiameter"));
             xFoundationHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xFoundationHow2.ToolName = Resources.Strings.CircleTwoPointsDiameter;
             xFoundationHow2.ToolTipText = xFoundationHow2.ToolName;
-            xFoundationHow2.ToolImageIndex = ImageFoundationCircleTwoPointsDiameter;
-            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(FoundationCircleTwoPointsDiameter_ToolClickHandler);
+            xFoundationHow2.ToolImageIndex = imgCircleTwoPoints;
+            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(toolNewCircle);
             xBaseFoundation.SubOrHowTools.Add(xFoundationHow2);
 
             xFoundationHow2 = new ToolsData(ResourceHelper.GetGuid("FoundationCircleThreePoints"));
             xFoundationHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xFoundationHow2.ToolName = Resources.Strings.CircleThreePoints;
             xFoundationHow2.ToolTipText = xFoundationHow2.ToolName;
-            xFoundationHow2.ToolImageIndex = ImageFoundationCircleThreePoints;
-            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(FoundationCircleThreePoints_ToolClickHandler);
+            xFoundationHow2.ToolImageIndex = imgCircleThreePoints;
+            xFoundationHow2.ToolClickHandler += new ToolClickEventHandler(toolCurvedCircle);
             xBaseFoundation.SubOrHowTools.Add(xFoundationHow2);
 
             ToolsData xBaseSlab = new ToolsData(ResourceHelper.GetGuid("FoundationToolDataPlate"));
             xBaseSlab.ToolName = Resources.Strings.strBasePlate;
             xBaseSlab.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xBaseSlab.ToolImageIndex = ImageBasePlate;
+            xBaseSlab.ToolImageIndex = imgBasePlate16;
             xBaseSlab.ToolTipText = xBaseSlab.ToolName;
             xBaseSlab.SubOrHowTools = new ToolsDataList();
             toolFoundation.SubOrHowTools.Add(xBaseSlab);
@@ -730,22 +727,22 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xSlabHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xSlabHow1.ToolName = Resources.Strings.strHowRect;
             xSlabHow1.ToolTipText = xSlabHow1.ToolName;
-            xSlabHow1.ToolImageIndex = ImageHoleModeRect;
-            xSlabHow1.ToolClickHandler += new ToolClickEventHandler(FoundationSlabHowRect_ToolClickHandler);
+            xSlabHow1.ToolImageIndex = imgDefaultHowRect;
+            xSlabHow1.ToolClickHandler += new ToolClickEventHandler(toolNewFoundationStrip);
             xBaseSlab.SubOrHowTools.Add(xSlabHow1);
 
             ToolsData xSlabHow2 = new ToolsData(ResourceHelper.GetGuid("FoundationToolPlatePoly"));
             xSlabHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xSlabHow2.ToolName = Resources.Strings.strHowPolygon;
             xSlabHow2.ToolTipText = xSlabHow2.ToolName;
-            xSlabHow2.ToolImageIndex = ImageHoleModePolygon;
-            xSlabHow2.ToolClickHandler += new ToolClickEventHandler(FoundationSlabHowPolygon_ToolClickHandler);
+            xSlabHow2.ToolImageIndex = imgDefaultHowPolygon;
+            xSlabHow2.ToolClickHandler += new ToolClickEventHandler(CmdCreateFoundation);
             xBaseSlab.SubOrHowTools.Add(xSlabHow2);
 
             ToolsData xBaseStrip = new ToolsData(ResourceHelper.GetGuid("FoundationToolDataStrip"));
             xBaseStrip.ToolName = Resources.Strings.strStripFoundations;
             xBaseStrip.ToolType = ToolsData.TypeOfTool.SpecializedTool;
-            xBaseStrip.ToolImageIndex = ImageBaseSlabSolid;
+            xBaseStrip.ToolImageIndex = imgStripFoundation16;
             xBaseStrip.ToolTipText = xBaseStrip.ToolName;
             xBaseStrip.SubOrHowTools = new ToolsDataList();
             toolFoundation.SubOrHowTools.Add(xBaseStrip);
@@ -754,22 +751,22 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xBaseStripHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xBaseStripHow1.ToolName = Resources.Strings.strTwoPoints;
             xBaseStripHow1.ToolTipText = xBaseStripHow1.ToolName;
-            xBaseStripHow1.ToolImageIndex = ImageWallModeTwoPoints;
-            xBaseStripHow1.ToolClickHandler += new ToolClickEventHandler(StripFoundationHowRect_ToolClickHandler);
+            xBaseStripHow1.ToolImageIndex = imgWallHow2;
+            xBaseStripHow1.ToolClickHandler += new ToolClickEventHandler(CmdCreateStripFoundation);
             xBaseStrip.SubOrHowTools.Add(xBaseStripHow1);
 
             ToolsData xBaseStripHow2 = new ToolsData(ResourceHelper.GetGuid("FoundationToolStripPoly"));
             xBaseStripHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xBaseStripHow2.ToolName = Resources.Strings.strMultiTwoPoints;
             xBaseStripHow2.ToolTipText = xBaseStripHow2.ToolName;
-            xBaseStripHow2.ToolImageIndex = ImageHoleModePolygon;
-            xBaseStripHow2.ToolClickHandler += new ToolClickEventHandler(StripFoundationHowPolygon_ToolClickHandler);
+            xBaseStripHow2.ToolImageIndex = imgDefaultHowPolygon;
+            xBaseStripHow2.ToolClickHandler += new ToolClickEventHandler(CmdCreateStripFoundationSequence);
             xBaseStrip.SubOrHowTools.Add(xBaseStripHow2);
 
             // Single foundations and base slabs share BaseLayoutProperties for BaseFoundation
             // index 0. Strip foundations use their own type with index 10.
-            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.SingleFoundation, false));
-            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.BaseSlab, false));
+            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.Foundation, false));
+            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.BasePlate, false));
             plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseFoundation), 0, false));
             plugInHost.RegisterBasePropertiesObject(new BaseStripFoundationProperties(typeof(BaseStripFoundation), 10, false));
             plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseStripFoundation), 10, false));
@@ -782,58 +779,58 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             #region edit wall
 
-            ToolsData xEditWallHow1 = new ToolsData(this.ResourceHelper.GetGuid("EditWallHow1"));
+            ToolsData xEditWallHow1 = new ToolsData(ResourceHelper.GetGuid("EditWallHow1"));
             xEditWallHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             // The placeholder text passed into the tool name marks the shortcut key, V, which is
             // registered two lines below. If the key changes, the text should change with it.
             xEditWallHow1.ToolName = String.Format(Resources.Strings.strEditWallHowExtend, "<v>");
             xEditWallHow1.ToolTipText = xEditWallHow1.ToolName;
-            xEditWallHow1.ToolImageIndex = ImageWallModeModExtend;
-            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(EditWallHow1_ToolClickHandler);
+            xEditWallHow1.ToolImageIndex = imgEditWallHow1;
+            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(toolNewExtendWall);
             // The V key in the map view starts this edit tool directly.
             ViewMapGeo.RegisteredShortcuts.Add(Keys.V, xEditWallHow1);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, ImageWalls, imagesToolsName, xEditWallHow1,
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, imgWallOuter, s_imageList, xEditWallHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Edit.ToString());
 
             // The variable is reused for each edit tool. Each instance has already been handed to
             // the host before it is reassigned.
-            xEditWallHow1 = new ToolsData(this.ResourceHelper.GetGuid("EditWallHow2"));
+            xEditWallHow1 = new ToolsData(ResourceHelper.GetGuid("EditWallHow2"));
             xEditWallHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             // The B shortcut is shown in the name the same way the V shortcut is for extend.
             xEditWallHow1.ToolName = String.Format(Resources.Strings.strEditWallHowTrim, "<b>");
             xEditWallHow1.ToolTipText = xEditWallHow1.ToolName;
-            xEditWallHow1.ToolImageIndex = ImageWallModeModTrim;
-            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(EditWallHow2_ToolClickHandler);
+            xEditWallHow1.ToolImageIndex = imgEditWallHow2;
+            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(toolNewTrimWall);
             ViewMapGeo.RegisteredShortcuts.Add(Keys.B, xEditWallHow1);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, ImageWalls, imagesToolsName, xEditWallHow1,
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, imgWallOuter, s_imageList, xEditWallHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Edit.ToString());
 
-            xEditWallHow1 = new ToolsData(this.ResourceHelper.GetGuid("EditWallHow3"));
+            xEditWallHow1 = new ToolsData(ResourceHelper.GetGuid("EditWallHow3"));
             xEditWallHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditWallHow1.ToolName = Resources.Strings.strEditWallHowDirection;
             xEditWallHow1.ToolTipText = xEditWallHow1.ToolName;
-            xEditWallHow1.ToolImageIndex = ImageWallModeModDirection;
-            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(EditWallHow3_ToolClickHandler);
+            xEditWallHow1.ToolImageIndex = imgEditWallHow3;
+            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(toolNewDirectionWall);
             // Direction, split and intersect have no keyboard shortcut.
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, ImageWalls, imagesToolsName, xEditWallHow1,
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, imgWallOuter, s_imageList, xEditWallHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Edit.ToString());
 
-            xEditWallHow1 = new ToolsData(this.ResourceHelper.GetGuid("EditWallHow4"));
+            xEditWallHow1 = new ToolsData(ResourceHelper.GetGuid("EditWallHow4"));
             xEditWallHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditWallHow1.ToolName = Resources.Strings.strEditWallHowSplit;
             xEditWallHow1.ToolTipText = xEditWallHow1.ToolName;
-            xEditWallHow1.ToolImageIndex = ImageWallModeModSplit;
-            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(EditWallHow4_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, ImageWalls, imagesToolsName, xEditWallHow1,
+            xEditWallHow1.ToolImageIndex = imgEditWallHow4;
+            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(toolNewSplitWall);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, imgWallOuter, s_imageList, xEditWallHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Edit.ToString());
 
-            xEditWallHow1 = new ToolsData(this.ResourceHelper.GetGuid("EditWallHow5"));
+            xEditWallHow1 = new ToolsData(ResourceHelper.GetGuid("EditWallHow5"));
             xEditWallHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditWallHow1.ToolName = Resources.Strings.strEditWallHowIntersect;
             xEditWallHow1.ToolTipText = xEditWallHow1.ToolName;
-            xEditWallHow1.ToolImageIndex = ImageWallModeModIntersect;
-            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(EditWallHow5_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, ImageWalls, imagesToolsName, xEditWallHow1,
+            xEditWallHow1.ToolImageIndex = imgEditWallHow5;
+            xEditWallHow1.ToolClickHandler += new ToolClickEventHandler(toolNewIntersectWall);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditWallToolName, imgWallOuter, s_imageList, xEditWallHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Edit.ToString());
             #endregion
 
@@ -845,54 +842,54 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow1;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditRotation;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow1_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow1;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewRotateBuilding);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("EditBuildingHow2"));
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow2;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditReflection;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow2_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow2;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewMirrorBuilding);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("EditBuildingHow3"));
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow3;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditMovingObj;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow3_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow3;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewMoveBuilding);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("EditBuildingHow4"));
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow4;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditRotationCopy;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow4_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow4;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewRotateBuilding2);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("EditBuildingHow5"));
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow5;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditReflectionCopy;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow5_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow5;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewMirrorBuilding2);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("EditBuildingHow6"));
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow6;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditMovingObjCopy;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow6_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow6;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewCopyBuilding);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("CopyMirroredBuilding"));
@@ -900,36 +897,36 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xEditBuildingHow1.ToolName = Resources.Strings.strCopyMirroredBuilding;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
             // Reuses the move-copy image, so this tool and the move-copy tool look the same.
-            xEditBuildingHow1.ToolImageIndex = ImageEditMovingObjCopy;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingCopyMirrored_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow6;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewMirrorBuilding2);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("EditBuildingHow7"));
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow7;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditResize;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow7_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow7;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewExtendBuilding);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             xEditBuildingHow1 = new ToolsData(ResourceHelper.GetGuid("EditBuildingHow8"));
             xEditBuildingHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xEditBuildingHow1.ToolName = Resources.Strings.strEditBuildingHow8;
             xEditBuildingHow1.ToolTipText = xEditBuildingHow1.ToolName;
-            xEditBuildingHow1.ToolImageIndex = ImageEditResizeCopy;
-            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(EditBuildingHow8_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, xEditBuildingHow1,
+            xEditBuildingHow1.ToolImageIndex = imgEditBuildingHow8;
+            xEditBuildingHow1.ToolClickHandler += new ToolClickEventHandler(toolNewExtendBuildingAllStories);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, xEditBuildingHow1,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
             
             ToolsData copyCurrentStory = new ToolsData(ResourceHelper.GetGuid("CopyStory"));
             copyCurrentStory.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             copyCurrentStory.ToolName = Resources.Strings.strCopyCurrentStory;
             copyCurrentStory.ToolTipText = copyCurrentStory.ToolName;
-            copyCurrentStory.ToolImageIndex = ImageEditCopyStory;
-            copyCurrentStory.ToolClickHandler += new ToolClickEventHandler(EditBuildingCopyCurStory_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, copyCurrentStory,
+            copyCurrentStory.ToolImageIndex = imgCopyStory16;
+            copyCurrentStory.ToolClickHandler += new ToolClickEventHandler(toolNewCopyStory);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, copyCurrentStory,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
             // move story for the building
@@ -937,9 +934,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
             moveStory.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             moveStory.ToolName = Resources.Strings.strMoveStory;
             moveStory.ToolTipText = moveStory.ToolName;
-            moveStory.ToolImageIndex = ImageEditMoveStory;
-            moveStory.ToolClickHandler += new ToolClickEventHandler(EditBuildingMoveStory_ToolClickHandler);
-            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, ImageEditBuilding, imagesToolsName, moveStory,
+            moveStory.ToolImageIndex = imgMoveStory16;
+            moveStory.ToolClickHandler += new ToolClickEventHandler(toolNewMoveStory);
+            plugInHost.ModificationToolbarAddTool(Resources.Strings.strEditBuildingToolName, imgEditBuildingUC, s_imageList, moveStory,
                 ApplicationRibbonTabs.Condruction, EditRibbonGroups.Building.ToString());
 
 
@@ -958,8 +955,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
             categoryDataHR = new CategoryToolsData(ResourceHelper.GetGuid("ConstructionalPartsHR"));
 
             categoryDataHR.CategoryPlugIn = this;
-            categoryDataHR.CategoryAndToolsImageList = imagesToolsName;
-            categoryDataHR.CategoryImageIndex = ImageCategory;
+            categoryDataHR.CategoryAndToolsImageList = s_imageList;
+            categoryDataHR.CategoryImageIndex = imgMainMenu;
             categoryDataHR.CategoryName = Resources.Strings.CategoryName;
             // This takes the tooltip from the main category's name. Both names come from the same
             // resource string, so they match.
@@ -972,7 +969,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xHRailTools.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xHRailTools.ToolName = Resources.Strings.strToolHandrail;
             xHRailTools.ToolTipText = xHRailTools.ToolName;
-            xHRailTools.ToolImageIndex = ImageRailingTool;
+            xHRailTools.ToolImageIndex = imgHandrail16;
             // Capacity is three but only two modes are added.
             xHRailTools.SubOrHowTools = new ToolsDataList(3);
             xHRailTools.AttachToBaseObjectType(typeof(BaseRailing), 0);
@@ -983,16 +980,16 @@ namespace Torvolio.PlugIns.ConstructionalParts
             xHRailHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xHRailHow1.ToolName = Resources.Strings.strHowPolyline;
             xHRailHow1.ToolTipText = xHRailHow1.ToolName;
-            xHRailHow1.ToolImageIndex = ImageRailingModePolyline;
-            xHRailHow1.ToolClickHandler += new ToolClickEventHandler(HandrailHowPolyLine_ToolClickHandler);
+            xHRailHow1.ToolImageIndex = imgHowPolyline;
+            xHRailHow1.ToolClickHandler += new ToolClickEventHandler(CmdCreateRailing);
             xHRailTools.SubOrHowTools.Add(xHRailHow1);
 
             ToolsData xHRailHow2 = new ToolsData(ResourceHelper.GetGuid("HandRailToolPolygon"));
             xHRailHow2.ToolType = ToolsData.TypeOfTool.SpecializedTool;
             xHRailHow2.ToolName = Resources.Strings.strChooseHorizontalPlane;
             xHRailHow2.ToolTipText = xHRailHow2.ToolName;
-            xHRailHow2.ToolImageIndex = ImageRailingModePolygon;
-            xHRailHow2.ToolClickHandler += new ToolClickEventHandler(HandrailHowPolygon_ToolClickHandler);
+            xHRailHow2.ToolImageIndex = imgDefaultHowPolygon;
+            xHRailHow2.ToolClickHandler += new ToolClickEventHandler(CmdCreateRailingRect);
             xHRailTools.SubOrHowTools.Add(xHRailHow2);
 
             // The railing property page is registered by type only, with no sub-type index.
@@ -1010,7 +1007,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             // GroupText.
             RibbonGroupData HRGroupData = new RibbonGroupData(Resources.Strings.strHandrail);
             HRGroupData.GroupText = Resources.Strings.strHandrail;
-            plugInHost.RibbonTabAddGroup(ApplicationRibbonTabs.ViewZoom.ToString(), HRGroupData, imagesToolsName);
+            plugInHost.RibbonTabAddGroup(ApplicationRibbonTabs.ViewZoom.ToString(), HRGroupData, s_imageList);
 
             // The group is found by its GroupText, so it must be the same string used when the
             // group was created.
@@ -1019,22 +1016,22 @@ namespace Torvolio.PlugIns.ConstructionalParts
             #endregion
 
             // These are static events, so the handlers stay attached for the life of the process.
-            BaseProperties.AddingDialogPages += BaseProperties_AddingDialogPages;
-            BaseLayoutProperties.TransferingLayout += BaseLayoutProperties_TransferingLayout;
+            BaseProperties.AddingDialogPages += OnAddDialogPages;
+            BaseLayoutProperties.TransferingLayout += OnWallLayout2DRepTransfer;
             BaseLayoutProperties.Editing2DRep += ConstructionalParts_Editing2DRep;
 
             Torvolio.PrilaZo.IO.IFileTypeCategory fileCategory;
             // A library category can be missing from IOManager. In that case no specialized
             // placement tool is mapped for that file type.
-            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.WindowLibrary];
+            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.Windows];
             if (fileCategory != null)
                 ToolPlaceObject.SpecializedToolTypes[fileCategory] = typeof(WindowTool);
 
-            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.DoorLibrary];
+            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.Doors];
             if (fileCategory != null)
                 ToolPlaceObject.SpecializedToolTypes[fileCategory] = typeof(DoorTool);
 
-            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.WindowConstructionLibrary];
+            fileCategory = Torvolio.PrilaZo.IO.IOManager.IOCategories[Torvolio.CaltaRa.AECCategoryType.WindowConstructions];
             if (fileCategory != null)
                 ToolPlaceObject.SpecializedToolTypes[fileCategory] = typeof(WindowConstructionTool);
 
@@ -1049,7 +1046,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             // Hooked last, after all tools and property pages exist, so pasted objects can be
             // handled by them.
-            Document.PasteCopiedObject += PlugInHost_PasteCopiedObject;
+            Document.PasteCopiedObject += OnPasteObject;
         }
         #endregion
     }

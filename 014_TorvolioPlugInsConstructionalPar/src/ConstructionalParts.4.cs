@@ -2,7 +2,6 @@ using Torvolio.PrilaZo;
 using Torvolio.CyCore;
 using Torvolio.CyMath;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Events;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyPlugIn;
@@ -13,8 +12,6 @@ using Torvolio.PlugIns.ConstructionalParts.Wall;
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Torvolio.CyCore.Propertization;
-using Torvolio.CyCore.Render;
 using Torvolio.PlugIns.ConstructionalParts.Openings;
 using Torvolio.PlugIns.ConstructionalParts.Chimney;
 using Torvolio.PlugIns.ConstructionalParts.Foundation;
@@ -77,12 +74,12 @@ namespace Torvolio.PlugIns.ConstructionalParts
                 // bearer type depends on the guid.
                 if (guid == ResourceHelper.GetGuid("BearerUnderBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CyAEC.Elements.WallType.Bearer, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CaltaRa.Elements.WallType.UnderBeam, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else if (guid == ResourceHelper.GetGuid("BearerUpstandBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CyAEC.Elements.WallType.BearerUpstand, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, CaltaRa.Elements.WallType.UpstandBeam, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else
@@ -99,12 +96,12 @@ namespace Torvolio.PlugIns.ConstructionalParts
             {
                 if (guid == ResourceHelper.GetGuid("BearerUnderBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CyAEC.Elements.WallType.Bearer, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUnderBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CaltaRa.Elements.WallType.UnderBeam, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else if (guid == ResourceHelper.GetGuid("BearerUpstandBeam"))
                 {
-                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CyAEC.Elements.WallType.BearerUpstand, false, false);
+                    Tool tool = new BearerTool(v.Document, v.ActiveFoil, Strings.strBearerUpstandBeam, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, CaltaRa.Elements.WallType.UpstandBeam, false, false);
                     v.Document.ToolStack.Push(tool, true);
                 }
                 else
@@ -180,23 +177,23 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             CyDialogDataList list = new CyDialogDataList();
 
-            WallLayoutWizard.WallLayoutData new_data = new WallLayoutWizard.WallLayoutData(WallLayoutWizard.ItemListSearchOptions.Buildings);
+            Wall.WallLayoutWizard.WallLayoutData new_data = new Wall.WallLayoutWizard.WallLayoutData(Wall.WallLayoutWizard.ItemListSearchOptions.Buildings);
 
             list.Add(new_data);
 
             if (wizard.ShowDialog(Application.MDIWindow, list) == DialogResult.OK)
             {
                 // Each wall group from the wizard gives its layout to every wall in that group.
-                foreach (WallLayoutWizard.WallLayoutType type in new_data.WallLayoutTypes)
+                foreach (Wall.WallLayoutWizard.WallLayoutType type in new_data.WallLayoutTypes)
                 {
-                    foreach (CyAEC.Elements.BaseWall wall in type.Walls)
+                    foreach (CaltaRa.Elements.BaseWall wall in type.Walls)
                     {
                         wall.LayoutProps.CopyValuesFrom(type.LayoutProps);
                     }
                 }
                 // After the repaint, the foil and the document are both flagged as modified so the
                 // change gets saved.
-                v.Document.UpdateAllViews(ViewUpdateReason.RepaintNeeded, null);
+                v.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, null);
 
                 v.ActiveFoil.Modified = true;
                 v.Document.IsModified = true;
@@ -209,30 +206,30 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             CyDialogDataList list = new CyDialogDataList();
 
-            WallLayoutWizard.TransferWallLayoutData new_data = new WallLayoutWizard.TransferWallLayoutData(WallLayoutWizard.ItemListSearchOptions.Buildings);
+            Wall.WallLayoutWizard.TransferWallLayoutData new_data = new Wall.WallLayoutWizard.TransferWallLayoutData(Wall.WallLayoutWizard.ItemListSearchOptions.Buildings);
 
             list.Add(new_data);
 
             if (wizard.ShowDialog(Application.MDIWindow, list) == DialogResult.OK)
             {
                 // FromBaseProps runs with this undo entry open.
-                Application.ActiveDocument.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Object, Strings.strWall);
+                Application.ActiveDocument.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, Strings.strWall);
 
                 // The target group is the one at CurrentIndex. Its walls take their layout from
                 // the first wall of the group at SourceIndex.
-                WallLayoutWizard.WallLayoutType type = new_data.WallLayoutTypes[new_data.CurrentIndex];
+                Wall.WallLayoutWizard.WallLayoutType type = new_data.WallLayoutTypes[new_data.CurrentIndex];
 
                 BaseObjectCollList old_list = new BaseObjectCollList();
 
                 for (int q = 0; q < type.Walls.Count; q++)
                 {
-                    CyAEC.Elements.BaseWall wall = type.Walls[q];
+                    CaltaRa.Elements.BaseWall wall = type.Walls[q];
 
                     old_list.Add(wall);
                 }
 
                 // The source group must contain at least one wall, because Walls[0] is read.
-                FromBaseProps(new_data.WallLayoutTypes[new_data.SourceIndex].Walls[0], old_list, type.AdjustmentType);
+                TransferWallLayouts(new_data.WallLayoutTypes[new_data.SourceIndex].Walls[0], old_list, type.AdjustmentType);
             }
         }
 
@@ -244,25 +241,25 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             CyDialogDataList list = new CyDialogDataList();
 
-            WallLayoutWizard.EditWallLayoutData new_wizard_data = new WallLayoutWizard.EditWallLayoutData(WallLayoutWizard.ItemListSearchOptions.Buildings);
+            Wall.WallLayoutWizard.EditWallLayoutData new_wizard_data = new Wall.WallLayoutWizard.EditWallLayoutData(Wall.WallLayoutWizard.ItemListSearchOptions.Buildings);
 
             list.Add(new_wizard_data);
 
             if (wizard.ShowDialog(Application.MDIWindow, list) == DialogResult.OK)
             {
-                doc.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Object, Strings.strWall);
+                doc.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, Strings.strWall);
 
                 // View managers are switched off during the loop, and the returned state is kept
                 // so it can be restored afterwards.
-                bool views_enabled = doc.DisableAllViewMans(ViewManEnableToggleFlags.UpdateProcessLocation);
+                bool views_enabled = doc.DisableAllViewMans(ViewManEnableToggleFlags.None);
 
                 // Only the wall group selected in the wizard (CurrentIndex) is edited.
-                WallLayoutWizard.WallLayoutType type = new_wizard_data.WallLayoutTypes[new_wizard_data.CurrentIndex];                
-                CyAEC.Elements.Layer.BaseLayoutProperties new_layer_props = new_wizard_data.WallLayoutTypes[new_wizard_data.CurrentIndex].LayoutProps;
+                Wall.WallLayoutWizard.WallLayoutType type = new_wizard_data.WallLayoutTypes[new_wizard_data.CurrentIndex];                
+                CaltaRa.Elements.Layer.BaseLayoutProperties new_layer_props = new_wizard_data.WallLayoutTypes[new_wizard_data.CurrentIndex].LayoutProps;
 
                 for (int w = 0; w < type.Walls.Count; w++)
                 {
-                    CyAEC.Elements.BaseWall wall = type.Walls[w];
+                    CaltaRa.Elements.BaseWall wall = type.Walls[w];
 
                     try
                     {
@@ -278,7 +275,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                         {
                             for (int j = 0; j < type.LayoutProps.Layers.Count; j++)
                             {
-                                CyAEC.Elements.BaseLayer layer = type.LayoutProps.Layers[j];
+                                CaltaRa.Elements.BaseLayer layer = type.LayoutProps.Layers[j];
 
                                 if (j > type.LockedLayerNewIndex)
                                 {
@@ -287,9 +284,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
                             }
                         }
 
-                        WallLayoutWizard.WallLayoutType wall_type = type;
+                        Wall.WallLayoutWizard.WallLayoutType wall_type = type;
 
-                        CyAEC.Elements.Wall.CenterlineAdjustmentType adjustment_type = wall_type.AdjustmentType;
+                        CaltaRa.Elements.Wall.CenterlineAdjustmentType adjustment_type = wall_type.AdjustmentType;
                         // Default reference side is 1. It changes only when side 0 or side 2 faces
                         // outside and an adjustment type other than None is chosen.
                         wall.Props.RelatedWallSide = 1;
@@ -298,20 +295,20 @@ namespace Torvolio.PlugIns.ConstructionalParts
                         // side. If both face outside, side 2 is checked last and its result wins.
                         for (int i = 0; i < 4; i++)
                         {
-                            if (wall.WallSides[i].IsOutside() && adjustment_type != CyAEC.Elements.Wall.CenterlineAdjustmentType.None)
+                            if (wall.WallSides[i].IsOutside() && adjustment_type != CaltaRa.Elements.Wall.CenterlineAdjustmentType.Axis)
                             {
                                 if (i == 0)
                                 {
                                     // With side 0 outside, Inside adjustment refers to the
                                     // opposite side 2; any other adjustment refers to side 0
                                     // itself.
-                                    wall.Props.RelatedWallSide = (adjustment_type == CyAEC.Elements.Wall.CenterlineAdjustmentType.Inside ? 2 : 0);
+                                    wall.Props.RelatedWallSide = (adjustment_type == CaltaRa.Elements.Wall.CenterlineAdjustmentType.Inside ? 2 : 0);
                                 }
                                 else if (i == 2)
                                 {
                                     // With side 2 outside, Outside adjustment refers to side 0;
                                     // any other adjustment keeps side 2.
-                                    wall.Props.RelatedWallSide = (adjustment_type == CyAEC.Elements.Wall.CenterlineAdjustmentType.Outside ? 0 : 2);
+                                    wall.Props.RelatedWallSide = (adjustment_type == CaltaRa.Elements.Wall.CenterlineAdjustmentType.Outside ? 0 : 2);
                                 }
                             }
                         }
@@ -344,9 +341,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
                         // Openings follow the centerline only when an adjustment type is set; with
                         // None they keep their positions.
-                        if (type.AdjustmentType != CyAEC.Elements.Wall.CenterlineAdjustmentType.None)
+                        if (type.AdjustmentType != CaltaRa.Elements.Wall.CenterlineAdjustmentType.Axis)
                         {
-                            foreach (CyAEC.Elements.BaseOpening opening in wall.Openings)
+                            foreach (CaltaRa.Elements.BaseOpening opening in wall.Openings)
                             {
                                 opening.Move(openings_offset, true);
                             }
@@ -370,9 +367,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
                 // InitializeUpdate and FinalizeUpdate enclose the AppliedData events.
                 // FinalizeUpdate receives both the original list and the list that
                 // InitializeUpdate returns.
-                BaseObjectCollList new_list = doc.InitializeUpdate(list1, CyAEC.ResourceHelper.GetString("strAssignPropertiesUndo"), false);
+                BaseObjectCollList new_list = doc.InitializeUpdate(list1, CaltaRa.ResourceHelper.GetString("strAssignPropertiesUndo"), false);
 
-                foreach (CyAEC.Elements.BaseWall wall in type.Walls)
+                foreach (CaltaRa.Elements.BaseWall wall in type.Walls)
                 {
                     CyCore.BaseObject aec_element = (CyCore.BaseObject)wall;
 
@@ -490,7 +487,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
         {
             if (v != null && v.IsGraphicView && v.Document != null)
             {
-                CyAEC.Model.BEnvironment env = CyAEC.AECManager.GetEnvironment(v.Document);
+                CaltaRa.Model.BEnvironment env = CaltaRa.AECManager.GetEnvironment(v.Document);
 
                 Building.CopyBuildingSettings form = new CopyBuildingSettings(v.Document,v);
 
@@ -554,7 +551,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
         static void toolNewCopyStory(IView v, Guid guid)
         {
-            BEnvironment env = CyAEC.AECManager.GetEnvironment(v.Document);
+            BEnvironment env = CaltaRa.AECManager.GetEnvironment(v.Document);
 
             // Nothing happens when there is no current building, so no dialog is shown.
             StoryProperties props = env.CurrentBuilding?.CurrentStory.Props;
@@ -618,15 +615,15 @@ namespace Torvolio.PlugIns.ConstructionalParts
         {
             // Foundation tools start only in an allowed view whose active foil is a foundation
             // plan. Otherwise the user gets an error and no tool is pushed.
-            if(!CheckViewAllowed(v, false) || !CheckAllowedFoundationPlan(v.ActiveFoil))
+            if(!CanUseView(v, false) || !CanUseFoil(v.ActiveFoil))
             {
-                ErrorFoundationNotInPlanLayer();
+                NotifyToolUnavailable();
                 return;
             }
 
             if (v != null && v.IsGraphicView && v.Document != null)
             {
-                Tool tool = new FoundationToolRectangle(v.Document, v.ActiveFoil, Strings.strFoundationToolName, CyAEC.Elements.Foundation.FoundationType.Foundation, Tool.ExclusiveMode.Exclusive);
+                Tool tool = new FoundationToolRectangle(v.Document, v.ActiveFoil, Strings.strFoundationToolName, CaltaRa.Elements.Foundation.FoundationType.Foundation, Tool.ExclusiveMode.Exclusive);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -634,9 +631,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
         static void toolNewDrippingConus(IView v, Guid guid)
         {
-            if (!CheckViewAllowed(v, false) || !CheckAllowedFoundationPlan(v.ActiveFoil))
+            if (!CanUseView(v, false) || !CanUseFoil(v.ActiveFoil))
             {
-                ErrorFoundationNotInPlanLayer();
+                NotifyToolUnavailable();
                 return;
             }
 
@@ -644,7 +641,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             {
                 // The final true sets this circle tool apart from the plain circle tools, which
                 // pass false.
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, Strings.strConus, null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.Radius2Points, false, CyAEC.Elements.Foundation.FoundationType.Foundation, true);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, Strings.strConus, null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.CenterRadius, false, CaltaRa.Elements.Foundation.FoundationType.Foundation, true);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -652,15 +649,15 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
         static void toolNewFoundationPolygon(IView v, Guid guid)
         {
-            if (!CheckViewAllowed(v, false) || !CheckAllowedFoundationPlan(v.ActiveFoil))
+            if (!CanUseView(v, false) || !CanUseFoil(v.ActiveFoil))
             {
-                ErrorFoundationNotInPlanLayer();
+                NotifyToolUnavailable();
                 return;
             }
 
             if (v != null && v.IsGraphicView && v.Document != null)
             {
-                Tool tool = new FoundationToolPolygon(v.Document, v.ActiveFoil, Strings.strFoundationToolName, CyAEC.Elements.Foundation.FoundationType.Foundation, Tool.ExclusiveMode.Exclusive);
+                Tool tool = new FoundationToolPolygon(v.Document, v.ActiveFoil, Strings.strFoundationToolName, CaltaRa.Elements.Foundation.FoundationType.Foundation, Tool.ExclusiveMode.Exclusive);
 
                 v.Document.ToolStack.Push(tool, true);
 
@@ -669,15 +666,15 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
         static void toolNewSimpleCircle(IView v, Guid guid)
         {
-            if (!CheckViewAllowed(v, false) || !CheckAllowedFoundationPlan(v.ActiveFoil))
+            if (!CanUseView(v, false) || !CanUseFoil(v.ActiveFoil))
             {
-                ErrorFoundationNotInPlanLayer();
+                NotifyToolUnavailable();
                 return;
             }
 
             if (v != null && v.IsGraphicView && v.Document != null)
             {
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.Radius2Points, false, CyAEC.Elements.Foundation.FoundationType.Foundation, false);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.CenterRadius, false, CaltaRa.Elements.Foundation.FoundationType.Foundation, false);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -685,9 +682,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
         static void toolNewCircle(IView v, Guid guid)
         {
-            if (!CheckViewAllowed(v, false) || !CheckAllowedFoundationPlan(v.ActiveFoil))
+            if (!CanUseView(v, false) || !CanUseFoil(v.ActiveFoil))
             {
-                ErrorFoundationNotInPlanLayer();
+                NotifyToolUnavailable();
                 return;
             }
 
@@ -695,7 +692,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             {
                 // Diameter2Points: the two clicks span the diameter. The radius variant uses
                 // Radius2Points.
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.Diameter2Points, false, CyAEC.Elements.Foundation.FoundationType.Foundation,false);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 2, ToolCircle.CircleType.CenterDiameter, false, CaltaRa.Elements.Foundation.FoundationType.Foundation,false);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -706,9 +703,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
             // Here the view and foundation plan checks run only when v is set.
             if (v != null)
             {
-                if (!CheckViewAllowed(v, false) || !CheckAllowedFoundationPlan(v.ActiveFoil))
+                if (!CanUseView(v, false) || !CanUseFoil(v.ActiveFoil))
                 {
-                    ErrorFoundationNotInPlanLayer();
+                    NotifyToolUnavailable();
                     return;
                 }
             }
@@ -722,7 +719,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             if (v != null && v.IsGraphicView && v.Document != null)
             {
                 // Three clicks define the circle through points on its radius.
-                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 3, ToolCircle.CircleType.Radius3Points, false, CyAEC.Elements.Foundation.FoundationType.Foundation,false);
+                Tool tool = new FoundationToolCircle(v.Document, v.ActiveFoil, CyCore.ResourceHelper.GetString("strCircleSingular"), null, Tool.ExclusiveMode.Exclusive, 3, ToolCircle.CircleType.ThreePointsToCircle, false, CaltaRa.Elements.Foundation.FoundationType.Foundation,false);
 
                 v.Document.ToolStack.Push(tool, true);
             }
@@ -730,9 +727,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
         static void toolNewFoundationStrip(IView v, Guid guid)
         {
-            if (!CheckViewAllowed(v, false) || !CheckAllowedFoundationPlan(v.ActiveFoil))
+            if (!CanUseView(v, false) || !CanUseFoil(v.ActiveFoil))
             {
-                ErrorFoundationNotInPlanLayer();
+                NotifyToolUnavailable();
                 return;
             }
 
@@ -740,7 +737,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             {
                 // The same rectangle tool as toolNewFoundationRect, but it creates a Strip
                 // foundation type.
-                Tool tool = new FoundationToolRectangle(v.Document, v.ActiveFoil, Strings.strFoundationToolName, CyAEC.Elements.Foundation.FoundationType.Strip, Tool.ExclusiveMode.Exclusive);
+                Tool tool = new FoundationToolRectangle(v.Document, v.ActiveFoil, Strings.strFoundationToolName, CaltaRa.Elements.Foundation.FoundationType.Foundation, Tool.ExclusiveMode.Exclusive);
 
                 v.Document.ToolStack.Push(tool, true);
             }

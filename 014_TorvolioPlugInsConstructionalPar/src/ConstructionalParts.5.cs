@@ -30,16 +30,16 @@ namespace Torvolio.PlugIns.ConstructionalParts
     {
       // If the view cannot be activated or foundations cannot be added to the active foil, the
       // wall gallery opens instead of the tool.
-      if (!Document_ActiveView(view, false) || !CmdIsFoundationFoundAdd(view.ActiveFoil))
+      if (!CanUseView(view, false) || !CanUseFoil(view.ActiveFoil))
       {
-        CmdOpenWallGallery();
+        NotifyToolUnavailable();
         return;
       }
 
       if (view != null && view.IsGraphicView && view.Document != null)
       {
         FoundationToolPolygon tool = new FoundationToolPolygon(view.Document, view.ActiveFoil, Resources.Strings.strFoundationToolName,
-                                                               CyAEC.Elements.Foundation.FoundationType.SinglePad, Tool.ExclusiveMode.Foundation);
+                                                               CaltaRa.Elements.Foundation.FoundationType.Foundation, Tool.ExclusiveMode.Exclusive);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -52,9 +52,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
     {
       if (view != null)
       {
-        if (!Document_ActiveView(view, true) || !CmdIsFoundationFoundAdd(view.ActiveFoil))
+        if (!CanUseView(view, true) || !CanUseFoil(view.ActiveFoil))
         {
-          CmdOpenWallGallery();
+          NotifyToolUnavailable();
           return;
         }
       }
@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         FoundationToolStripes tool = new FoundationToolStripes(view.Document, view.ActiveFoil, Resources.Strings.strFoundationToolName,
                                                                null, WallTool.CursorType.TwoPoints,
-                                                               Tool.ExclusiveMode.Foundation, false, false);
+                                                               Tool.ExclusiveMode.Exclusive, false, false);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -72,9 +72,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
     {
       if (view != null)
       {
-        if (!Document_ActiveView(view, true) || !CmdIsFoundationFoundAdd(view.ActiveFoil))
+        if (!CanUseView(view, true) || !CanUseFoil(view.ActiveFoil))
         {
-          CmdOpenWallGallery();
+          NotifyToolUnavailable();
           return;
         }
       }
@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       if (view != null && view.IsGraphicView && view.Document != null)
       {
         FoundationToolStripes tool = new FoundationToolStripes(view.Document, view.ActiveFoil, Resources.Strings.strFoundationToolName,
-                                                               null, WallTool.CursorType.TwoPointsSequenced, Tool.ExclusiveMode.Foundation,
+                                                               null, WallTool.CursorType.TwoPointsSequenced, Tool.ExclusiveMode.Exclusive,
                                                                false,
                                                                false);
         view.Document.ToolStack.Push(tool, true);
@@ -180,10 +180,10 @@ namespace Torvolio.PlugIns.ConstructionalParts
       Document doc = Application.ActiveDocument;
       // View managers stay off until the end so the many remove and insert calls do not trigger
       // redraws in between. Nothing here re-enables them if a later step throws.
-      doc.DisableAllViewMans();
+      doc.DisableAllViewMans(ViewManEnableToggleFlags.None);
       // A single undo entry covers every changed wall and every connected wall, so one undo
       // reverts the whole transfer. It must be closed before InitializeUpdate runs.
-      doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, Resources.Strings.strWall);
+      doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Resources.Strings.strWall);
 
       BaseObjectCollList connectedWalls = new BaseObjectCollList();
       // Each wall is handled on its own. If one throws, it is skipped and the rest still get the
@@ -201,7 +201,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
           wall.LayoutProps.CopyValuesFrom(source.LayoutProps);
           // Uses 1 when there is no centre-line adjustment or the wall is not an outer wall;
           // otherwise Outside gives 2 and any other adjustment gives 0.
-          wall.Props.RelatedWallSide = adjustment == CenterlineAdjustmentType.None || !wall.IsOuterWall()
+          wall.Props.RelatedWallSide = adjustment == CenterlineAdjustmentType.Axis || !wall.IsOuterWall()
                                          ? 1
                                          : adjustment == CenterlineAdjustmentType.Outside ? 2 : 0;
           wall.Thickness = source.Thickness;
@@ -283,7 +283,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       if (layoutProps != null && layoutProps.Parent is BaseWall parent)
       {
         Document doc = Application.ActiveDocument;
-        doc.DisableAllViewMans();
+        doc.DisableAllViewMans(ViewManEnableToggleFlags.None);
 
         // The finally block turns the view managers back on even if the dialog or the copying
         // throws.

@@ -3,17 +3,9 @@ namespace Torvolio.PlugIns.ConstructionalParts
     using System;
     using System.Reflection;
     using System.Windows.Forms;
-    using Torvolio.Core;
     using Torvolio.CyPlugIn;
-    using Torvolio.Data;
-    using Torvolio.GraphicsSystem;
     using Torvolio.PlugIns.ConstructionalParts.Resources;
-    using Torvolio.UI;
-    using Torvolio.UI.Services;
-    using Torvolio.Util;
     using Infragistics.Win;
-    using Torvolio.Data.Visualization;
-    using Torvolio.Data.Builder;
 
     /// <summary>
     /// Construction parts plugin.</summary>
@@ -149,98 +141,98 @@ namespace Torvolio.PlugIns.ConstructionalParts
 			try
 			{
 				// This is set before any image is added because every Add call below passes
-				// o.TransparentColor as its mask colour. Magenta pixels in the bitmaps are the
+				// s_imageList.TransparentColor as its mask colour. Magenta pixels in the bitmaps are the
 				// ones treated as transparent.
-				o.TransparentColor = System.Drawing.Color.Magenta;
+				s_imageList.TransparentColor = System.Drawing.Color.Magenta;
                 // The colour depth is set before the list is filled. Changing it after images have
                 // been added would affect images already in the list.
-                o.ColorDepth = ColorDepth.Depth32Bit;
+                s_imageList.ColorDepth = ColorDepth.Depth32Bit;
 				// основные
-				o.Images.Clear();
+				s_imageList.Images.Clear();
 
 				// Each field stores the value that Images.Add returns, and tools look up their
 				// picture by that value. The list is cleared first so these values start over on
 				// every construction rather than growing after earlier entries.
-				imgMainMenu = o.Images.Add(ResourceHelper.LoadBitmap("ConstructionalParts.bmp"), o.TransparentColor);
-				imgWallOuter = o.Images.Add(ResourceHelper.LoadBitmap("btnWallOuter"), o.TransparentColor);
-				imgWallCarryingInner = o.Images.Add(ResourceHelper.LoadBitmap("btnWallCarryingInner"), o.TransparentColor);
-				imgWallNotCarryingInner = o.Images.Add(ResourceHelper.LoadBitmap("btnWallNotCarryingInner"), o.TransparentColor);
-				imgWallLightWeight = o.Images.Add(ResourceHelper.LoadBitmap("btnWallLightWeight"), o.TransparentColor);
-				imgWallMoveable = o.Images.Add(ResourceHelper.LoadBitmap("btnWallMoveable"), o.TransparentColor);
-				imgWallDivideRoom = o.Images.Add(ResourceHelper.LoadBitmap("btnWallDivideRoom"), o.TransparentColor);
-				imgWallFacade = o.Images.Add(ResourceHelper.LoadBitmap("btnWallFacade"), o.TransparentColor);
+				imgMainMenu = s_imageList.Images.Add(ResourceHelper.LoadBitmap("ConstructionalParts.bmp"), s_imageList.TransparentColor);
+				imgWallOuter = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWallOuter"), s_imageList.TransparentColor);
+				imgWallCarryingInner = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWallCarryingInner"), s_imageList.TransparentColor);
+				imgWallNotCarryingInner = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWallNotCarryingInner"), s_imageList.TransparentColor);
+				imgWallLightWeight = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWallLightWeight"), s_imageList.TransparentColor);
+				imgWallMoveable = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWallMoveable"), s_imageList.TransparentColor);
+				imgWallDivideRoom = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWallDivideRoom"), s_imageList.TransparentColor);
+				imgWallFacade = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWallFacade"), s_imageList.TransparentColor);
 				// Some resource names carry a ".bmp" suffix and others do not. Each name is passed
 				// exactly as it is stored, so a new entry must copy the spelling of its resource.
-				imgWallHow1 = o.Images.Add(ResourceHelper.LoadBitmap("WallHow1.bmp"), o.TransparentColor);
-				imgWallHow2 = o.Images.Add(ResourceHelper.LoadBitmap("WallHow2.bmp"), o.TransparentColor);
-				imgWallHow3 = o.Images.Add(ResourceHelper.LoadBitmap("WallHow3.bmp"), o.TransparentColor);
-				imgWallHow4 = o.Images.Add(ResourceHelper.LoadBitmap("WallHow4.bmp"), o.TransparentColor);
-				imgSupportRun = o.Images.Add(ResourceHelper.LoadBitmap("btnSupportElliptical"), o.TransparentColor);
-				imgSupportRect = o.Images.Add(ResourceHelper.LoadBitmap("btnSupportRect"), o.TransparentColor);
-				imgCeiling = o.Images.Add(ResourceHelper.LoadBitmap("btnCeiling"), o.TransparentColor);
-				imgWindow = o.Images.Add(ResourceHelper.LoadBitmap("btnWindow"), o.TransparentColor);
-				imgWindowConstruction = o.Images.Add(ResourceHelper.LoadBitmap("btnWindowConstruction"), o.TransparentColor);
+				imgWallHow1 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("WallHow1.bmp"), s_imageList.TransparentColor);
+				imgWallHow2 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("WallHow2.bmp"), s_imageList.TransparentColor);
+				imgWallHow3 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("WallHow3.bmp"), s_imageList.TransparentColor);
+				imgWallHow4 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("WallHow4.bmp"), s_imageList.TransparentColor);
+				imgSupportRun = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnSupportElliptical"), s_imageList.TransparentColor);
+				imgSupportRect = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnSupportRect"), s_imageList.TransparentColor);
+				imgCeiling = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnCeiling"), s_imageList.TransparentColor);
+				imgWindow = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWindow"), s_imageList.TransparentColor);
+				imgWindowConstruction = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnWindowConstruction"), s_imageList.TransparentColor);
 
-				imgDefaultHowFree = o.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowFree"), o.TransparentColor);
-				imgDefaultHowRect = o.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowRect"), o.TransparentColor);
-				imgDefaultHowCircle = o.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowCircle"), o.TransparentColor);
-				imgDefaultHowPolygon = o.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowPolygon"), o.TransparentColor);
-				imgDefaultHowRelative = o.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowRelative"), o.TransparentColor);
-				imgDoor = o.Images.Add(ResourceHelper.LoadBitmap("btnDoor"), o.TransparentColor);
-				imgHoleWall = o.Images.Add(ResourceHelper.LoadBitmap("btnHoleWall"), o.TransparentColor);
-				imgHoleCeiling = o.Images.Add(ResourceHelper.LoadBitmap("btnHoleCeiling"), o.TransparentColor);
-				imgCutOut = o.Images.Add(ResourceHelper.LoadBitmap("btnCutOut"), o.TransparentColor);
-				imgChimney = o.Images.Add(ResourceHelper.LoadBitmap("btnChimney"), o.TransparentColor);
+				imgDefaultHowFree = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowFree"), s_imageList.TransparentColor);
+				imgDefaultHowRect = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowRect"), s_imageList.TransparentColor);
+				imgDefaultHowCircle = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowCircle"), s_imageList.TransparentColor);
+				imgDefaultHowPolygon = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowPolygon"), s_imageList.TransparentColor);
+				imgDefaultHowRelative = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnDefaultHowRelative"), s_imageList.TransparentColor);
+				imgDoor = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnDoor"), s_imageList.TransparentColor);
+				imgHoleWall = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnHoleWall"), s_imageList.TransparentColor);
+				imgHoleCeiling = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnHoleCeiling"), s_imageList.TransparentColor);
+				imgCutOut = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnCutOut"), s_imageList.TransparentColor);
+				imgChimney = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnChimney"), s_imageList.TransparentColor);
 
-				imgBearerUnderBeam = o.Images.Add(ResourceHelper.LoadBitmap("btnBearerUnderBeam"), o.TransparentColor);
-				imgBearerUpstandBeam = o.Images.Add(ResourceHelper.LoadBitmap("btnBearerUpstandBeam"), o.TransparentColor);
+				imgBearerUnderBeam = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnBearerUnderBeam"), s_imageList.TransparentColor);
+				imgBearerUpstandBeam = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnBearerUpstandBeam"), s_imageList.TransparentColor);
 				// The bearer construction modes load names without the "btn" prefix. The field
 				// order here need not match the order of the fields declared above.
-				imgBearerHow1 = o.Images.Add(ResourceHelper.LoadBitmap("BearerHow1"), o.TransparentColor);
-				imgBearerHow2 = o.Images.Add(ResourceHelper.LoadBitmap("BearerHow2"), o.TransparentColor);
+				imgBearerHow1 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("BearerHow1"), s_imageList.TransparentColor);
+				imgBearerHow2 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("BearerHow2"), s_imageList.TransparentColor);
 
-				imgEditWall = o.Images.Add(ResourceHelper.LoadBitmap("btnEditWall"), o.TransparentColor);
-				imgEditWallHow1 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow1"), o.TransparentColor);
-				imgEditWallHow2 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow2"), o.TransparentColor);
-				imgEditWallHow3 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow3"), o.TransparentColor);
-				imgEditWallHow4 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow4"), o.TransparentColor);
-				imgEditWallHow5 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow5"), o.TransparentColor);
+				imgEditWall = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditWall"), s_imageList.TransparentColor);
+				imgEditWallHow1 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow1"), s_imageList.TransparentColor);
+				imgEditWallHow2 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow2"), s_imageList.TransparentColor);
+				imgEditWallHow3 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow3"), s_imageList.TransparentColor);
+				imgEditWallHow4 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow4"), s_imageList.TransparentColor);
+				imgEditWallHow5 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditWallHow5"), s_imageList.TransparentColor);
 
-				imgEditBuildingUC = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuilding"), o.TransparentColor);
-				imgEditBuildingHow1 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow1"), o.TransparentColor);
-				imgEditBuildingHow2 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow2"), o.TransparentColor);
-				imgEditBuildingHow3 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow3"), o.TransparentColor);
-				imgEditBuildingHow4 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow4"), o.TransparentColor);
-				imgEditBuildingHow5 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow5"), o.TransparentColor);
-				imgEditBuildingHow6 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow6"), o.TransparentColor);
-				imgEditBuildingHow7 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow7"), o.TransparentColor);
-				imgEditBuildingHow8 = o.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow8"), o.TransparentColor);
+				imgEditBuildingUC = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuilding"), s_imageList.TransparentColor);
+				imgEditBuildingHow1 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow1"), s_imageList.TransparentColor);
+				imgEditBuildingHow2 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow2"), s_imageList.TransparentColor);
+				imgEditBuildingHow3 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow3"), s_imageList.TransparentColor);
+				imgEditBuildingHow4 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow4"), s_imageList.TransparentColor);
+				imgEditBuildingHow5 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow5"), s_imageList.TransparentColor);
+				imgEditBuildingHow6 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow6"), s_imageList.TransparentColor);
+				imgEditBuildingHow7 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow7"), s_imageList.TransparentColor);
+				imgEditBuildingHow8 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnEditBuildingHow8"), s_imageList.TransparentColor);
 
 				// The "16" in these resource and field names is part of the name as it stands. It
 				// must be kept when the resource is looked up.
-				imgCopyStory16 = o.Images.Add(ResourceHelper.LoadBitmap("imgCopyStory16"), o.TransparentColor);
-				imgMoveStory16 = o.Images.Add(ResourceHelper.LoadBitmap("imgMoveStory16"), o.TransparentColor);
+				imgCopyStory16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgCopyStory16"), s_imageList.TransparentColor);
+				imgMoveStory16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgMoveStory16"), s_imageList.TransparentColor);
 
-				imgCeilingOnOff = o.Images.Add(ResourceHelper.LoadBitmap("btnCeilingOnOff"), o.TransparentColor);
+				imgCeilingOnOff = s_imageList.Images.Add(ResourceHelper.LoadBitmap("btnCeilingOnOff"), s_imageList.TransparentColor);
 
 				// основание
-				imgFoundation16 = o.Images.Add(ResourceHelper.LoadBitmap("imgFoundation16"), o.TransparentColor);
-				imgStripFoundation16 = o.Images.Add(ResourceHelper.LoadBitmap("imgStripFoundation16"), o.TransparentColor);
-				imgBasePlate16 = o.Images.Add(ResourceHelper.LoadBitmap("imgBasePlate16"), o.TransparentColor);
+				imgFoundation16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgFoundation16"), s_imageList.TransparentColor);
+				imgStripFoundation16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgStripFoundation16"), s_imageList.TransparentColor);
+				imgBasePlate16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgBasePlate16"), s_imageList.TransparentColor);
 
 				// поручень
-				imgCircleCenterRadius = o.Images.Add(ResourceHelper.LoadBitmap("imgCircleCenterRadius"), o.TransparentColor);
-				imgCircleTwoPoints = o.Images.Add(ResourceHelper.LoadBitmap("imgCircleTwoPoints"), o.TransparentColor);
-				imgCircleThreePoints = o.Images.Add(ResourceHelper.LoadBitmap("imgCircleThreePoints"), o.TransparentColor);
-				imgHowPolyline = o.Images.Add(ResourceHelper.LoadBitmap("imgHowPolyline"), o.TransparentColor);
-				imgHandrail16 = o.Images.Add(ResourceHelper.LoadBitmap("imgHandrail16"), o.TransparentColor);
+				imgCircleCenterRadius = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgCircleCenterRadius"), s_imageList.TransparentColor);
+				imgCircleTwoPoints = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgCircleTwoPoints"), s_imageList.TransparentColor);
+				imgCircleThreePoints = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgCircleThreePoints"), s_imageList.TransparentColor);
+				imgHowPolyline = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgHowPolyline"), s_imageList.TransparentColor);
+				imgHandrail16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgHandrail16"), s_imageList.TransparentColor);
 
 				//плоскость вдоль пути
-				imgPlanePath = o.Images.Add(ResourceHelper.LoadBitmap("imgPlanePath"), o.TransparentColor);
+				imgPlanePath = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgPlanePath"), s_imageList.TransparentColor);
 
 				//макет
-				imgEditBaseLayout16 = o.Images.Add(ResourceHelper.LoadBitmap("imgEditBaseLayout16"), o.TransparentColor);
-				imgWallEdit2DLayout16 = o.Images.Add(ResourceHelper.LoadBitmap("imgWallEdit2DLayout16"), o.TransparentColor);
+				imgEditBaseLayout16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgEditBaseLayout16"), s_imageList.TransparentColor);
+				imgWallEdit2DLayout16 = s_imageList.Images.Add(ResourceHelper.LoadBitmap("imgWallEdit2DLayout16"), s_imageList.TransparentColor);
 			}
 			catch (Exception Exp)
 			{

@@ -6,14 +6,12 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.EventArguments;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyVisu.Public;
 using MouseEventArgs = System.Windows.Forms.MouseEventArgs;
-using Torvolio.PrilaZo.ExceptionHandling;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Elements;
 
@@ -43,7 +41,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 			{
 				// Exclusivity and start view map are base class fields, so they are set here
 				// rather than passed to the base constructor.
-				exclusivityMode	 = ExclusiveMode.ExclusiveOfRZ;	// set a base class variable
+				exclusivityMode	 = ExclusiveMode.Exclusive;	// set a base class variable
 				startViewMap	 = viewMap;						// set a base class variable
 
 				if (this.foil is BFoilAEC)
@@ -64,7 +62,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					{
 						Poly2List poly2List = new Poly2List();
 						foreach (Poly3 poly3 in this.outlines)
-						    poly2List.Add(new Poly2(poly3, Util.AxisType.axisZ) );
+						    poly2List.Add(new Poly2(poly3, Util.AxisType.ZAxis) );
 
 						// Example: outlines spanning x 0..20 and y 0..10 give a reference point of
 						// (10, 5).
@@ -98,7 +96,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					else
 					{
                         // Standard cursor to select reference point
-                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.longCross);
+                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
                     }
 				}
 			}
@@ -147,7 +145,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				// Without outlines there is nothing to preview or move, so every click is
 				// swallowed.
 				if (this.outlines == null)
-				    return Result.Processing;
+				    return Result.GoOn;
 
 				// First click in pick mode: it fixes the reference point and sets up the toggles,
 				// options and cursor; the move itself needs a second click.
@@ -174,8 +172,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 					this.cursor = new CursorBaseObject(this, this.objects, this.referencePoint);
 
-					UpdateAllViews(ViewUpdateReason.reasonQuick);
-					return Result.Processing;
+					UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+					return Result.GoOn;
 				}
 				else
 				{
@@ -183,7 +181,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				    // move is applied and the tool ends.
 				    this.ApplyTranslation();
 				    UpdateAllViews(ViewUpdateReason.reasonAccu);
-					return Result.CalledEndToolAutomatically;
+					return Result.Done;
 				}
 			}
 			/// <summary>
@@ -245,13 +243,13 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 				// post-process
 				if (        aborted == false
-				         && result == Result.CalledEndToolAutomatically)
+				         && result == Result.Done)
 					ApplyTranslation();
 
 				// A finish that was not aborted reports Processing, so the tool stays active after
 				// the base class finish.
 				if (aborted == false)
-					return Result.Processing;
+					return Result.GoOn;
 
 				return result;
 			}
@@ -337,7 +335,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 			{
 				// View managers are switched off during the move and turned back on only if this
 				// call turned them off, even when the move throws.
-				bool active = document.DisableAllViewMans(ViewManEnableToggleFlags.DisableComponentManager);
+				bool active = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
 				try
 				{
 				    int count = this.objects.Count;
@@ -383,13 +381,13 @@ namespace Torvolio.PlugIns.ConstructionalParts
 								try
 								{
 									// test first for mutability
-									if (    theObject.IsMutableBy(Modifications.MovedByPoints) == false
-									     && theObject.IsMutableBy(Modifications.MovedByVectors) == false)
+									if (    theObject.IsMutableBy(Modifications.Transform) == false
+									     && theObject.IsMutableBy(Modifications.Transform) == false)
 										continue;
 									// then for parent
 									BaseObject mutationParent = theObject.GetMutationParent(Modifications.Move);
 									if (    mutationParent != null
-									     && (mutationParent.IsMutableBy(Modifications.MovedByPoints) == true || mutationParent.IsMutableBy(Modifications.MovedByVectors) == true))
+									     && (mutationParent.IsMutableBy(Modifications.Transform) == true || mutationParent.IsMutableBy(Modifications.Transform) == true))
 									{
 										continue;
 									}

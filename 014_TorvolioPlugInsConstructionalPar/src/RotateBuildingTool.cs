@@ -6,7 +6,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.EventArguments;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
@@ -23,7 +22,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 		/// Tool that rotates a whole building with the elements on all its stories about the
 		/// vertical axis through a reference point.
 		/// </summary>
-		public class RotateBuildingTool : Tool, IRotationTool
+		public class RotateBuildingTool : Tool
 		{
 			private BBuilding building;
 			private BaseObjectCollList objects = new BaseObjectCollList();
@@ -41,7 +40,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 			public RotateBuildingTool(IViewMap viewMap, Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, bool withReferencePoint)
 				: base(doc, foil, undoText, cursor, exclusiveMode)
 			{
-				exclusivityMode	 = ExclusiveMode.ExclusiveOfRZ;	// set a base class variable
+				exclusivityMode	 = ExclusiveMode.Exclusive;	// set a base class variable
 				startViewMap	 = viewMap;						// set a base class variable
 
 				BFoilAEC aecFoil = this.foil as BFoilAEC;
@@ -61,7 +60,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					{
 						Poly2List poly2List = new Poly2List();
 						foreach (Poly3 poly3 in this.outlines)
-						    poly2List.Add(new Poly2(poly3, Util.AxisType.axisZ));
+						    poly2List.Add(new Poly2(poly3, Util.AxisType.ZAxis));
 
 						Vector2 bbCenter = poly2List.GetBBox().GetCenter();
 						this.referencePoint = new Vector3(bbCenter);
@@ -72,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					else
 					{
 						// Standard cursor to select reference point
-                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.longCross);
+                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
                     }
 
                     // In pick mode the options control is created only once the reference point
@@ -150,7 +149,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				base.TransferPoint(point);
 
 				if (this.outlines == null)
-				    return Result.Processing;
+				    return Result.GoOn;
 
 				// First click in pick mode only sets the pivot; the rotation needs a second click.
 				if (this.referencePoint == null)
@@ -163,8 +162,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 					this.cursor = new RotateBuildingCursor(this, this.objects, this.outlines, this.referencePoint);
 
-					UpdateAllViews(ViewUpdateReason.reasonQuick);
-					return Result.Processing;
+					UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+					return Result.GoOn;
 				}
 				else
 				{
@@ -172,7 +171,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				    // last mouse move.
 				    this.angle = CalculateAngle(point);
 				    this.ApplyRotation();
-				    return Result.CalledEndToolAutomatically;
+				    return Result.Done;
 				}
 			}
 			/// <summary>
@@ -227,12 +226,12 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 				// post-process
 				if (        aborted == false
-				         && result == Result.CalledEndToolAutomatically)
+				         && result == Result.Done)
 					ApplyRotation();
 
 				// A finish that was not aborted reports Processing, so the tool stays active.
 				if (aborted == false)
-					return Result.Processing;
+					return Result.GoOn;
 
 				return result;
 			}
@@ -311,7 +310,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				    return;
 
 				// View managers are turned back on only if this call turned them off.
-				bool active=document.DisableAllViewMans(ViewManEnableToggleFlags.DisableComponentManager);
+				bool active=document.DisableAllViewMans(ViewManEnableToggleFlags.None);
                 try
                 {
                     // The angle is negated when passed on, and the cursor preview applies the same

@@ -948,7 +948,7 @@ namespace Torvolio.PlugIns.SolarPlants
                 BaseRoofShapeEx roofShape = plant.Parent as BaseRoofShapeEx;
                 if (roofShape != null)
                 {
-                    double angle = (CyMath.Constants.PI / 2) - plant.ParentRoofCrease.Pitch;
+                    double angle = CyMath.Constants.PIover2 - plant.ParentRoofCrease.Pitch;
                     double z = roofShape.RoofProps.CladdingProps.CladdingThickness / CyMath.Util.Cos(plant.ParentRoofCrease.Pitch);
                     double catetus = CyMath.Util.Sqrt(z * z - roofShape.RoofProps.CladdingProps.CladdingThickness * roofShape.RoofProps.CladdingProps.CladdingThickness);
 

@@ -1,6 +1,7 @@
 using System.Drawing;
 
 using Torvolio.CyCore;
+using Torvolio.PlugIns.SolarPlants.Plants;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu;

@@ -45,15 +45,15 @@ namespace Torvolio.PlugIns.SolarPlants
 				// profile a single vertical layer; with both profiles present the direction
 				// chooses the crossed variant, and anything else gives Undefined.
 				if ((roofSolarProps.ProfileDirection == MountingDirection.Horizontal) && mountingData.ProfileV == null)
-					return MountingSystemType.Horizontal;
+					return MountingSystemType.StandardHorizontalMounted;
 				else if ((roofSolarProps.ProfileDirection == MountingDirection.Vertical) && mountingData.ProfileH == null)
-					return MountingSystemType.Vertical;
+					return MountingSystemType.StandardVerticalMounted;
 				else if ((roofSolarProps.ProfileDirection == MountingDirection.Horizontal) && mountingData.ProfileH != null && mountingData.ProfileV != null)
-					return MountingSystemType.HorizontalWithCross;
+					return MountingSystemType.CrossRailsHorizontalMounted;
 				else if ((roofSolarProps.ProfileDirection == MountingDirection.Vertical) && mountingData.ProfileH != null && mountingData.ProfileV != null)
-					return MountingSystemType.VerticalWithCross;
+					return MountingSystemType.CrossRailsVerticalMounted;
 				else
-					return MountingSystemType.Undefined;
+					return MountingSystemType.Unknown;
 			}
 		}
 		#endregion Properties
@@ -79,16 +79,16 @@ namespace Torvolio.PlugIns.SolarPlants
 
 			switch (SystemType)
 			{
-				case MountingSystemType.Horizontal:
+				case MountingSystemType.StandardHorizontalMounted:
 					HorizontalMounted();
 					break;
-				case MountingSystemType.Vertical:
+				case MountingSystemType.StandardVerticalMounted:
 					StandardVerticalMounted(0.5, mountingData.MaxAnchorDistanceVert);
 					break;
-				case MountingSystemType.HorizontalWithCross:
+				case MountingSystemType.CrossRailsHorizontalMounted:
 					TwoLayerHorizontalMounted();
 					break;
-				case MountingSystemType.VerticalWithCross:
+				case MountingSystemType.CrossRailsVerticalMounted:
 					TwoLayerVerticalMounted();
 					break;
 				default:
@@ -105,16 +105,16 @@ namespace Torvolio.PlugIns.SolarPlants
 
 			switch (SystemType)
 			{
-				case MountingSystemType.Horizontal:
+				case MountingSystemType.StandardHorizontalMounted:
 				// With crossed vertical layers the upper horizontal rails carry the modules, so
 				// clamps follow the horizontal profile axes, as in the single horizontal case.
-				case MountingSystemType.VerticalWithCross:
+				case MountingSystemType.CrossRailsVerticalMounted:
 					ComputeModuleClampsHori(bottomProfileY, mountingResult.ProfileAxesH);
 					break;
-				case MountingSystemType.Vertical:
+				case MountingSystemType.StandardVerticalMounted:
 				// With crossed horizontal layers the upper vertical rails carry the modules, so
 				// clamps follow the vertical rails, as in the single vertical case.
-				case MountingSystemType.HorizontalWithCross:
+				case MountingSystemType.CrossRailsHorizontalMounted:
 					ComputeModuleClampsVert(bottomProfileY);
 					break;
 				default:

@@ -56,7 +56,7 @@ namespace Torvolio.PlugIns.SolarPlants
                 plant.AutoValidateRoofCrease = false;
                 plant.SetParentRoof(roofCrease.ParentRoof);
                 plant.SetParentRoofCrease(roofCrease);
-                plant.PanelProps.Orientation = PanelOrientation.Landscape2;
+                plant.PanelProps.Orientation = PanelOrientation.Landscape;
                 mountingProps.CrossProfileDirection = Torvolio.PlugIns.SolarPlants.Plants.MountingDirection.None;
                 mountingProps.UpdateProperties(plant.PanelProps, plant.PlantProps, true);
                 // Only the first surface of the roof face is used, and its centre becomes the
@@ -104,15 +104,15 @@ namespace Torvolio.PlugIns.SolarPlants
                 // View updates are suspended while the roof element is detached, gets the plant as
                 // a child and is attached again. The finally block turns them back on only if this
                 // call was the one that disabled them.
-                bool oldDisableAllViewMans = doc.DisableAllViewMans(ViewManEnableToggleFlags.NoRendering);
+                bool oldDisableAllViewMans = doc.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
                 try
                 {
                     doc.ViewManRemove(roofCrease.ParentRoofElement, false);
                     roofCrease.ParentRoofElement.AddChildElement(plant, false);
                     // Insertion sits inside its own user undo entry, so the whole plant can be
                     // undone in one step.
-                    doc.DocUndoManager.OpenEntry(UndoManager.UndoType.User, ResourceHelper.GetString("strSolarPanelPlural"));
-                    doc.Insert(plant, roofCrease.ParentRoofElement.Foil, ResourceHelper.GetString("strSolarPanelPlural"));
+                    doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, Torvolio.CaltaRa.ResourceHelper.GetString("strSolarPanelPlural"));
+                    doc.Insert(plant, roofCrease.ParentRoofElement.Foil, Torvolio.CaltaRa.ResourceHelper.GetString("strSolarPanelPlural"));
                     doc.DocUndoManager.CloseEntry();
                     doc.ViewManInsert(roofCrease.ParentRoofElement, false);
                 }
@@ -195,8 +195,8 @@ namespace Torvolio.PlugIns.SolarPlants
                 // update state handed back at the end.
                 bool oldDisableUpdate = area.InitializeUpdate();
 
-                var left = solarAreaProps.Contour[0].GetPointMin(AxisType.X).x;
-                var bottom = solarAreaProps.Contour[0].GetPointMin(AxisType.Y).y;
+                var left = solarAreaProps.Contour[0].GetPointMin(Util.AxisType.X).x;
+                var bottom = solarAreaProps.Contour[0].GetPointMin(Util.AxisType.Y).y;
                 // Without a plane from the outer contour, the XY plane is used. The fallback
                 // origin is the contour's smallest X and smallest Y, which need not be a point of
                 // the contour.

@@ -189,18 +189,18 @@ namespace Torvolio.PlugIns.SolarPlants
             BaseRoofSolarPlantProperties.SystemSupportsOptLaying = true;
             // The "DE" key guards against registering the local data types twice. This matters
             // because Add throws on a duplicate key when Initialize runs more than once.
-            if (!LocalDataTypes.ContainsKey("DE"))
+            if (!SolarReimbursementData.LocalDataTypes.ContainsKey("DE"))
             {
-                LocalDataTypes.Add("DE", typeof(SolarReimbursement));
-                LocalDataTypes.Add("AT", typeof(SolarReimbursement));
-                LocalDataTypes.Add("GB", typeof(SolarReimbursement));
+                SolarReimbursementData.LocalDataTypes.Add("DE", typeof(SolarReimbursement));
+                SolarReimbursementData.LocalDataTypes.Add("AT", typeof(SolarReimbursement));
+                SolarReimbursementData.LocalDataTypes.Add("GB", typeof(SolarReimbursement));
             }
 
             PlugInMenuEntry configMenu = new PlugInMenuEntry(this, Strings.mnuViewSolarWidget, MenuCategories.View,
-                SubMenuCategories.Views, SolarView_Click)
+                SubMenuCategories.ViewOther, SolarView_Click)
             {
                 IsCheckable = true,
-                Activate = MenuEntryActivation.ButtonClick
+                Activate = MenuEntryActivation.Active
             };
             plugInHost.MenuAddEntry(configMenu);
             SolarWidgetEntryKey = configMenu.Key;
@@ -462,7 +462,7 @@ namespace Torvolio.PlugIns.SolarPlants
             // A full view update is run only when the exclusion entry was first created. Later
             // toggles rely on AdjustVisibility alone.
             if (restartViews)
-                view.ViewMap.UpdateView(ViewUpdateReason.BaseObject);
+                view.ViewMap.UpdateView(ViewUpdateReason.ObjectManipulation, view.ViewMap);
         }
 
         private void Control_VisibleChanged(object sender, EventArgs e)
@@ -842,7 +842,7 @@ namespace Torvolio.PlugIns.SolarPlants
                     baseSolarPanelProperties.SetDataReference(baseProp as CyDialogData);
                     baseSolarPanelProperties.ListImage = Resources.Images.imgBaseSolarPanel32;
                     baseSolarPanelProperties.TreeImage = Resources.Images.imgBaseSolarPanel16;
-                    baseSolarPanelProperties.Text = ResourceHelper.GetString("strSolarPanelSingular");
+                    baseSolarPanelProperties.Text = Torvolio.CaltaRa.ResourceHelper.GetString("strSolarPanelSingular");
 
                     if (e.ParentPageNode != null)
                     {
@@ -981,7 +981,7 @@ namespace Torvolio.PlugIns.SolarPlants
             EditValueDialog dlg = new EditValueDialog(res);
             dlg.Description = Strings.strDistanceDescription;
             dlg.Title = Strings.strDistanceTitle;
-            dlg.ValueType = NumericValueType.Distance;
+            dlg.ValueType = NumericValueType.Length;
             if (dlg.ShowDialog(Application.MDIWindow) == DialogResult.OK)
             {
                 res = dlg.CurrentValue;
@@ -1294,7 +1294,7 @@ namespace Torvolio.PlugIns.SolarPlants
             // there, and the results are mapped back with the inverse matrix. The test and the
             // clip flatten topClip by dropping its Z in that frame, so the result is only correct
             // when topClip lies in or near the same plane.
-            Plane3 plane = poly.GetPolygonPlane();
+            Plane plane = poly.GetPolygonPlane();
             Matrix4 to2Dmatrix = plane.CreateInverseMatrix();
             Poly3Ex poly2 = new Poly3Ex(poly);
             poly2.Transform(to2Dmatrix);
@@ -1302,7 +1302,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
             Poly3 clip2 = new Poly3(topClip);
             clip2.Transform(to2Dmatrix);
-            Poly2 clip2D = new Poly2(clip2, AxisType.Z);
+            Poly2 clip2D = new Poly2(clip2, Util.AxisType.Z);
 
             // When the outline neither has a point inside the clip nor crosses it, the method
             // returns early and skips the clipper. A clip that lies wholly inside the outline is
@@ -1330,7 +1330,7 @@ namespace Torvolio.PlugIns.SolarPlants
             int bcCnt = 0;
             foreach (Poly2 p2d in polygonIntersections)
             {
-                if (p2d.Winding == WindingRule.ToTheLeft)
+                if (p2d.Winding == Util.WindingRule.CounterClockwise)
                 {
                     baseContour = p2d;
                     bcCnt++;
@@ -1412,7 +1412,7 @@ namespace Torvolio.PlugIns.SolarPlants
             {
                 if (profileU == null)
                 {
-                    IFileTypeCategory category = IOManager.IOCategories[(AECCategoryType.Profile)];
+                    IFileTypeCategory category = IOManager.IOCategories[(AECCategoryType.Profiles)];
                     // The fallback U-profile, a rectangle of 80 by 40 mm, is created only when a
                     // .profile loader is registered. Otherwise the method returns before the
                     // parts-list material is created.
@@ -1520,7 +1520,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
             BaseSolarData baseSolarAreaData = new BaseSolarData(document, propList);
 
-            document.InsertInternally(baseSolarAreaData, Document.UndoMode.AddUndo);
+            document.InsertInternally(baseSolarAreaData, Document.UndoMode.CreateItem);
 
             return baseSolarAreaData;
         }
@@ -1559,7 +1559,7 @@ namespace Torvolio.PlugIns.SolarPlants
             BaseSolarData baseSolarAreaData = RetrieveSolarPlant(document);
             if (baseSolarAreaData != null)
             {
-                document.Remove(baseSolarAreaData, Document.UndoMode.AddUndo);
+                document.Remove(baseSolarAreaData, Document.UndoMode.CreateItem);
             }
         }
 
@@ -1922,7 +1922,7 @@ namespace Torvolio.PlugIns.SolarPlants
         internal static void UpdatePartsList(BaseSolarPlant solarPlant)
         {
             // This throws when called before Initialize has created the parts-list control.
-            partsListHandlingControl.PartsListHandler.UpdateSolarPlant(solarPlant, true);
+            partsListHandlingControl.PartsListHandler.UpdatePartsList(solarPlant, true);
         }
 
         /// <summary>

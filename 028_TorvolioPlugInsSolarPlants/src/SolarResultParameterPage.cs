@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.SolarPlants
             }
             else
             {
-                InitializeComponent();
+                InitializeLayout();
             }
         }
 
@@ -126,17 +126,17 @@ namespace Torvolio.PlugIns.SolarPlants
             // transfer does not run twice.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.Empty;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             SolarResultProperties data = Data as SolarResultProperties;
             if (data == null)
             {
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
             }
             // This stays the result if an exception is logged below before either branch
             // completes.
-            UpdateDialogDataResult updateDialogDataResult = UpdateDialogDataResult.PostExecute;
+            UpdateDialogDataResult updateDialogDataResult = UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
             try
@@ -158,8 +158,8 @@ namespace Torvolio.PlugIns.SolarPlants
 
                     // Listeners are only told about the update after the results have been
                     // recomputed.
-                    data.InvokeEvent(DialogDataEventType.Update, null, EventArgs.Empty);
-                    updateDialogDataResult = UpdateDialogDataResult.Updated;
+                    data.InvokeEvent(DialogDataEventType.AppliedToData, null, EventArgs.Empty);
+                    updateDialogDataResult = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.SolarPlants
                     numPerformanceRatio.Value = data.PerformanceRatio;
                     _solarParamsControl?.UpdateDialogData(false, data.ReimbursementData);
 
-                    updateDialogDataResult = UpdateDialogDataResult.AllValuesTransfered;
+                    updateDialogDataResult = UpdateDialogDataResult.DialogUpdated;
                 }
             }
             catch (Exception ex)
@@ -287,7 +287,7 @@ namespace Torvolio.PlugIns.SolarPlants
         public override void PostInitialize()
         {
             base.PostInitialize();
-            InitializeComponent();
+            InitializeLayout();
         }
 
         /// <summary>

@@ -118,16 +118,16 @@ namespace Torvolio.PlugIns.SolarPlants
 			if (this.updatingDialogData)
 			{
 				// prevent endless recursion...
-				return UpdateDialogDataResult.NoSuccess;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			SolarResultProperties resultProps = this.Data as SolarResultProperties;
 			if (resultProps == null)
 			{
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
-			UpdateDialogDataResult result = UpdateDialogDataResult.Success;
+			UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
 			this.updatingDialogData = true;
 			try
 			{
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				// other direction reports NoChange.
 				if (updateDialogData)
 				{
-					result = UpdateDialogDataResult.NoChange;
+					result = UpdateDialogDataResult.NoOperation;
 				}
 				else
 				{
@@ -165,7 +165,7 @@ namespace Torvolio.PlugIns.SolarPlants
 						this.numNumberOfModules.Value = plantSection.NumberOfModules;
 						this.numSectionPower.Value = plantSection.PeakPower * plantSection.NumberOfModules;
 					}
-					result = UpdateDialogDataResult.Updated;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 			}
 			catch (Exception ex)
@@ -215,7 +215,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				return;
 			}
 
-			((CyDialogData)resultProps).InvokeEvent(DialogDataEventType.PageChanged, null, EventArgs.Empty);
+			((CyDialogData)resultProps).InvokeEvent(DialogDataEventType.UpdateDialog, null, EventArgs.Empty);
 		}
 
 		#endregion
@@ -457,7 +457,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			this.numSystemLosses.Editable = false;
 			resources.ApplyResources(this.numSystemLosses, "numSystemLosses");
 			((Control)this.numSystemLosses).Name = "numSystemLosses";
-			this.numSystemLosses.ValueType = NumericValueType.Percent;
+			this.numSystemLosses.ValueType = NumericValueType.Percentage;
 			//
 			// numEffectivity
 			//
@@ -465,7 +465,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			this.numEffectivity.Editable = false;
 			resources.ApplyResources(this.numEffectivity, "numEffectivity");
 			((Control)this.numEffectivity).Name = "numEffectivity";
-			this.numEffectivity.ValueType = NumericValueType.Percent;
+			this.numEffectivity.ValueType = NumericValueType.Percentage;
 			//
 			// numAzimuth
 			//

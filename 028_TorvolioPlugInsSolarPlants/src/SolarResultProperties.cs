@@ -368,7 +368,7 @@ namespace Torvolio.PlugIns.SolarPlants
       // The inverter loss (1 - efficiency) and the common losses are added and clamped to 0..1
       // before subtracting from 1. With 0.95 and 0.20, the ratio is 1 - 0.25 = 0.75. If the losses
       // reach 1 or more, the ratio is 0.
-      get { return 1 - Util.Max(0.0, Util.Min(1.0, (1 - m_inverterEfficiency) + m_commonLosses)); }
+      get { return 1 - Torvolio.CyMath.Util.Max(0.0, Torvolio.CyMath.Util.Min(1.0, (1 - m_inverterEfficiency) + m_commonLosses)); }
     }
 
     //! own consumption percentage
@@ -583,7 +583,7 @@ namespace Torvolio.PlugIns.SolarPlants
           m_sumPeakPower += section.PeakPower * section.NumberOfModules;
 
           if (computeSections)
-            section.Compute();
+            section.CalculateYields();
         }
 
         // This must run after the loop, because the area weights use the summed module area. With

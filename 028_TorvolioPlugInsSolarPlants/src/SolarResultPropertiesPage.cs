@@ -82,6 +82,24 @@ namespace Torvolio.PlugIns.SolarPlants
 		{
 		}
 
+		/// <summary>
+		/// With preInitialize only the size and title are read from resources and no controls are
+		/// built; PostInitialize builds them later.
+		/// </summary>
+		public SolarResultPropertiesPage(bool preInitialize)
+		{
+			if (preInitialize)
+			{
+				preInitialized = true;
+				var resources = new System.Resources.ResourceManager(typeof(SolarResultPropertiesPage));
+				preInitSize = (Size)resources.GetObject("$this.Size");
+				preInitText = resources.GetString("$this.Text");
+				return;
+			}
+
+			CreateControls();
+		}
+
 		protected override void Dispose(bool disposing)
 		{
 			if (disposing)
@@ -97,14 +115,14 @@ namespace Torvolio.PlugIns.SolarPlants
 			// editor values or the checkbox can trigger another update round.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoChanges;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			SolarResultProperties solarResultProperties = base.Data as SolarResultProperties;
 			if (solarResultProperties == null)
 			{
-				return UpdateDialogDataResult.NoObject;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
-			UpdateDialogDataResult result = UpdateDialogDataResult.AllChanges;
+			UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
 			updatingDialogData = true;
 			try
 			{
@@ -112,7 +130,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				{
 					solarResultProperties.OwnConsumptionPercentage = numOwnConsumptionPercentage.Value;
 					solarResultProperties.ActualPriceOfPower = numActualPriceOfPower.Value;
-					result = UpdateDialogDataResult.Successful;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 				else
 				{
@@ -131,7 +149,7 @@ namespace Torvolio.PlugIns.SolarPlants
 					}
 					numOwnConsumptionPercentage.Value = solarResultProperties.OwnConsumptionPercentage;
 					numActualPriceOfPower.Value = solarResultProperties.ActualPriceOfPower;
-					result = UpdateDialogDataResult.AllNew;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 				// Runs in both directions so the derived savings and feed-in amounts always use
 				// the share and price just saved or loaded.
@@ -399,7 +417,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			numOwnConsumptionPercentage.MaxValue = 1.0;
 			numOwnConsumptionPercentage.Name = "numOwnConsumptionPercentage";
 			numOwnConsumptionPercentage.Value = 0.3;
-			numOwnConsumptionPercentage.ValueType = NumericValueType.Real;
+			numOwnConsumptionPercentage.ValueType = NumericValueType.Common;
 			grpWidget.Controls.Add(chkShowSolarWidget);
 			componentResourceManager.ApplyResources(grpWidget, "grpWidget");
 			grpWidget.Name = "grpWidget";

@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
 		private void lblValue_DoubleClick(object sender, EventArgs e)
 		{
-			SolarPlants.gq(Torvolio.CyCore.Application.ActiveDocument);
+			SolarPlants.PlaceSolarPlant(Torvolio.CyCore.Application.ActiveDocument);
 			SolarPlants.UpdateSolarWidget(Torvolio.CyCore.Application.ActiveDocument);
 		}
 

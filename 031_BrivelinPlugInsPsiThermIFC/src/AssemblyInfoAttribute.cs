@@ -1,10 +1,10 @@
 using System;
 using System.Windows.Forms;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
 
 
 namespace Brivelin.PlugIns.PsiThermIFC

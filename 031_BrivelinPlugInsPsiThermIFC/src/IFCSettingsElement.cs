@@ -1,13 +1,13 @@
 using System;
 using System.Runtime.Serialization;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyMath;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyCore.Guides;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyMath;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyCore.Guides;
+using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm;
 using NineRays.Obfuscator;
 

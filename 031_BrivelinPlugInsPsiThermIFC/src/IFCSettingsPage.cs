@@ -1,7 +1,7 @@
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 
 namespace Brivelin.PlugIns.PsiThermIFC
 {

@@ -6,13 +6,13 @@ using System.Resources;
 using System.Windows.Forms;
 
 
-using Brivelin.CyCore;
-using Brivelin.PrilaZo;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyGUI.Base;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.CyCore;
+using Torvolio.PrilaZo;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyGUI.Base;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyGUI.Drawing;
 
 namespace Brivelin.PlugIns.PsiThermIFC
 {
@@ -124,7 +124,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                 {
                     // When no category is supplied, nothing is written, yet the method still
                     // returns true.
-                    configCat.WriteEntry(ksDefaultProjectPath, defaultFilename);
+                    configCat.SetValue(ksDefaultProjectPath, defaultFilename);
                 }
                 return true;
             }

@@ -1,10 +1,10 @@
 using System;
 using System.Windows.Forms;
 
-using Brivelin.CyCore;
+using Torvolio.CyCore;
 
 using MelviZa.Controls;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm;
 
 namespace Brivelin.PlugIns.PsiThermIFC

@@ -5,33 +5,30 @@ using System.Windows.Forms;
 using System.Reflection;
 using System.IO;
 
-using Brivelin.CyPlugIn;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyCore.Graphics3D.Surfaces;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyCore.Guides;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.CyMath.Geo3D.Topology;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
+using Torvolio.CyPlugIn;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Guides;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
 using Brivelin.PlugIns.PsiTherm;
-using Brivelin.CyAEC;
+using Torvolio.CaltaRa;
 using MelviZa.Ifc;
-using Brivelin.CyAEC.Materials;
-using Brivelin.CyCore.Libraries;
+using Torvolio.CaltaRa.Materials;
 using MelviZa.Controls;
-using MelviZa.Forms;
-using Brivelin.PrilaZo.Win32;
-using Brivelin.CyCore.Licensing;
-using Application = Brivelin.CyCore.Application;
+using Brivelin.PlugIns.PsiTherm.Forms;
+using Torvolio.PrilaZo.Win32;
+using Torvolio.CyCore.Licensing;
+using Application = Torvolio.CyCore.Application;
 
 namespace Brivelin.PlugIns.PsiThermIFC
 {
@@ -141,7 +138,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
 
             #region Fügt einen Menüeintrag hinzu
             PlugInMenuEntry peg = new PlugInMenuEntry(this, LocalizedTexts.IfcMenuEntry,
-                                                      MenuCategories.Tools, SubMenuCategories.Isometrics, menuClick);
+                                                      MenuCategories.Tools, SubMenuCategories.ToolsPlugIns, menuClick);
             // default(MenuEntryActivation) leaves activation at the enum's zero value.
             peg.Activate = default(MenuEntryActivation);
             plugInHost.MenuAddEntry(peg);
@@ -270,7 +267,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
         {
             // Looks up the host-registered instance so that changes land on the shared object. A
             // new instance is used only if none is found, and its changes are then not shared.
-            IFCSettingsProperties settingsProp = (IFCSettingsProperties)Application.BaseProps.FindBaseProperties(typeof(IFCSettingsElement), (int)BaseProperties.BasePropertiesID.Element);
+            IFCSettingsProperties settingsProp = (IFCSettingsProperties)Application.BaseProps.FindBaseProperties(typeof(IFCSettingsElement), 0);
             if (settingsProp == null)
                 settingsProp = new IFCSettingsProperties();
 
@@ -297,7 +294,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                     CyDialogDefaultsEventArgs ev = new CyDialogDefaultsEventArgs(page);
                     // Uses the user-level category, with the second argument letting the indexer
                     // create it if it is missing.
-                    string category = settingsProp.GetCategoryName(CyConfigCategoryType.UserConfig);
+                    string category = settingsProp.GetCategoryName(CyConfigCategoryType.DefaultDialogData);
                     ev.ConfigCategory = GlobalConfig.Categories[category, true];
 
                     // write the default values to the registry for the eckband save properties
@@ -315,7 +312,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
         /// </summary>
         /// <param name="view">Active view</param>
         /// <param name="actionID">Menu action ID of the IMenuUserClient instance</param>
-        void ToolTest1Function(Brivelin.CyCore.IView view, Guid actionID)
+        void ToolTest1Function(Torvolio.CyCore.IView view, Guid actionID)
         {
 
             try
@@ -479,7 +476,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
 				// further in this method.
 				nullMaterial = AECManager.MaterialDatabase.FindMaterial("September-012");
 			}
-            PosNumDialog dlg = new PosNumDialog(getNextPosNum(), "");
+            PosNumDescriptionDialog dlg = new PosNumDescriptionDialog(getNextPosNum(), "");
             dlg.StartPosition = FormStartPosition.CenterParent;
             // Cancelling leaves TheBackResults unset, which the back handler uses to skip its
             // question.
@@ -504,7 +501,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                 // inherit the horizontal, solid, dark-green style. A fresh default is used only if
                 // none is registered.
                 GuideProperties guideProps = (GuideProperties)Application.BaseProps.FindBaseProperties(
-                                    typeof(BGuide), (int)BaseProperties.BasePropertiesID.Element);
+                                    typeof(BGuide), 0);
                 if (guideProps == null)
                 {
                     Logging.Log(this, LocalizedTexts.IfcMessGuide, LocalizedTexts.IfcMessGuideCont, LoggingType.Warning);
@@ -513,11 +510,11 @@ namespace Brivelin.PlugIns.PsiThermIFC
                 guideProps.GuideType = GuideType.Horizontal;
                 guideProps.LineType = guideLineType;
                 guideProps.LineProps.LineStyle = LineStyle.Solid;
-                guideProps.LineProps.PenStyle = PenStyle.Massiv_Level1;
+                guideProps.LineProps.PenStyle = PenStyle.Solid;
                 guideProps.LineProps.LineColor = Color.DarkGreen;
 
 
-                // Each section line becomes a guide on the detail's foil. DontRecord keeps these
+                // Each section line becomes a guide on the detail's foil. UndoMode.None keeps these
                 // insertions out of undo.
                 foreach (Line2 line in sectionalResults.TheResults.Lines)
                 {
@@ -529,7 +526,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                         GuideType.Horizontal, GuideLineExtensionType.Tangent,
                         guideLineType, guideProps, pt1, pt2);
                     defaultElement.ParentDocument.Insert(newBphGuide, defaultElement.ParentFoil,
-                        Document.UndoMode.DontRecord);
+                        Document.UndoMode.None);
                 }
             }
 
@@ -569,12 +566,12 @@ namespace Brivelin.PlugIns.PsiThermIFC
                     // Conductivity and colour from the file always override the values of the
                     // database material.
                     material.SetThermalConductivity(pC.Material.Lambda);
-                    material.FillStyleSchematicRep.FillColor = pC.Material.HeatColor;
+                    material.FillStyle.FillColor = pC.Material.HeatColor;
                     foreach (Poly2 poly in pC.PolyList)
                     {
                         // Each polygon of the contour becomes its own heat area with normal mesh
                         // density.
-                        defaultElement.CreateHeatArea(poly, material, false, eMeshDensity.Normal, false);
+                        defaultElement.CreateHeatArea(poly, material, false, eMeshDensity.middle, false);
                     }
                 }
             }
@@ -659,7 +656,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
         /// Aufgerufen wenn auf den Menüeinträge unter Project-Menu geklickt wird
         /// </summary>
         /// <param name="view">die aktuelle View </param>
-        void menuClick(IView view)
+        void menuClick(IView view, string key)
         {
             try
             {
@@ -755,7 +752,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                 // one, it is disabled unless the base module is licensed.
                 if (Application.Version.SpecialEditionName == null)
                 {
-                    if (Brivelin.CyCore.Application.Version.IsDemo)
+                    if (Torvolio.CyCore.Application.Version.IsDemo)
                     {
                         return true;
                     }
@@ -813,7 +810,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
             // The host-stored plug-in data must contain the whole concatenated key string.
             // Otherwise nothing is initialised, and licsInitialized stays false, so the check runs
             // again on every call.
-            DemoFlag = Brivelin.CyCore.Application.PlugInHost.GetPluginDataString(this);
+            DemoFlag = Torvolio.CyCore.Application.PlugInHost.GetPluginDataString(this);
             if (DemoFlag != null)
                 if (DemoFlag.IndexOf(pathAndFeatureFlags) >= 0)
                 {

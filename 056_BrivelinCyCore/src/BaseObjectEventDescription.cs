@@ -48,5 +48,7 @@ namespace Torvolio.CyCore
 		AutoUpdateProperty,
 		MergedFrom,
 		IsBeingCopied,
+		/// <summary>The object's editable state changed.</summary>
+		Editable,
 	}
 }

@@ -239,6 +239,10 @@ namespace Torvolio.CyCore
 				{
 				return this.docIsModified;
 				}
+			set
+				{
+				this.SetDirtyFlag(value);
+				}
 			}
 
 		/// <summary>
@@ -477,6 +481,18 @@ namespace Torvolio.CyCore
 		/// foils are printed in.
 		/// </summary>
 		public event EventHandler ChangePrintingSequence;
+
+		/// <summary>
+		/// Raised when MoveObjects starts moving a group of objects, before any of them moves.
+		/// </summary>
+		[field: NonSerialized]
+		public event EventHandler MovingObjects;
+
+		/// <summary>
+		/// Raised when MoveObjects has moved the whole group.
+		/// </summary>
+		[field: NonSerialized]
+		public event EventHandler ObjectsMoved;
 
 
 		#region ReconstructedReferences
@@ -3598,6 +3614,7 @@ namespace Torvolio.CyCore
 
 			try
 				{
+				this.MovingObjects?.Invoke(this, EventArgs.Empty);
 				BaseObjectCollList involvedFoils = new BaseObjectCollList();
 				foreach (BaseObject baseObject in objects)
 					{
@@ -3663,6 +3680,7 @@ namespace Torvolio.CyCore
 				}
 			finally
 				{
+				this.ObjectsMoved?.Invoke(this, EventArgs.Empty);
 				if (viewMansAreDisabled)
 				{
 				this.EnableAllViewMans(true);

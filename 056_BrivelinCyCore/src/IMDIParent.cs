@@ -85,6 +85,12 @@ namespace Torvolio.CyCore
 
 		void CategoryAddTools(CategoryToolsData categoryToolData, ApplicationRibbonTabs ribbonTab = ApplicationRibbonTabs.None, string ribbonGroupKey = null);
 
+		/// <summary>Adds one tool to the category (under the given parent tool of it, Guid.Empty: at its top).</summary>
+		void CategoryAddTool(Guid categoryID, Guid parentToolID, ImageList toolImages, ToolsData toolData, ApplicationRibbonTabs ribbon = ApplicationRibbonTabs.None, string ribbonGroupKey = null);
+
+		/// <summary>Clicks the tool with the key as the user would (the handlers of the tool run).</summary>
+		void InvokeToolClickEvent(string toolKey);
+
 		void ModificationToolbarAddTool(string categoryName, int categoryImageIndex, ImageList categoryImages, ToolsData tool, CategoryToolsData.LargeImageDic largeImages = null);
 
 		/// <summary>Adds the tool to the category, the category also as a popup menu to the group of the ribbon tab.</summary>

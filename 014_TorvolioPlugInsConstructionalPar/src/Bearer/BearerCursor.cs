@@ -5,14 +5,13 @@ using System.Windows.Forms;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
+using Cursor = Torvolio.CyCore.Cursors.Cursor;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyVisu.Public;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Geometry.Solids;
 
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.FittingObjects.Wall;
 
 using Torvolio.PlugIns.ConstructionalParts.Wall;
 
@@ -190,9 +189,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                 double level = tool.Story.Level;
                 // Solid walls hang below the next level: the top is at LevelAtPos and the bottom
                 // is Height lower. Example: 3.0 - 0.4 gives a bottom at 2.6 and a top at 3.0.
-                if (tool.WallProps.WallType == WallType.Solid)
+                if (tool.WallProps.WallType == WallType.Outer)
                 {
-                    level = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
+                    level = tool.Story.LevelAtPos(start2d, StoryLevelType.FinishedFloor, false) - tool.WallProps.Height;
                 }
                 double height = tool.WallProps.Height;
 
@@ -307,9 +306,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                 {
                     Vector3 cursorpos = Cursor3D.GetWorldPosition();
                     cursorpos.z = point.z;
-                    if (tool.WallProps.WallType == WallType.Solid)
+                    if (tool.WallProps.WallType == WallType.Outer)
                     {
-                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
+                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.FinishedFloor, false) - tool.WallProps.Height;
                     }
                     base.Draw3D(viewMap, cursorpos);
                     return;
@@ -346,11 +345,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                     lastEnd = point;
                     Vector3 cursorpos = Cursor3D.GetWorldPosition();
                     cursorpos.z = point.z;
-                    if (tool.WallProps.WallType == WallType.Solid)
+                    if (tool.WallProps.WallType == WallType.Outer)
                     {
                         // For Left and Right this uses the already shifted start point, matching
                         // the box that was just built.
-                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
+                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.FinishedFloor, false) - tool.WallProps.Height;
                     }
                     base.Draw3D(viewMap, cursorpos);
                 }

@@ -106,12 +106,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       // back into this method.
       if (this.updatingDialogData)
       {
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
       }
       BaseWallProperties baseWallProperties = base.Data as BaseWallProperties;
       if (baseWallProperties == null)
       {
-        return UpdateDialogDataResult.Error;
+        return UpdateDialogDataResult.DataInvalid;
       }
       this.updatingDialogData = true;
       UpdateDialogDataResult result;
@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
           // width typed here.
           this.baseLayoutProps.AdjustLayout(baseWallProperties.Thickness);
         }
-        result = UpdateDialogDataResult.DialogDataUpdated;
+        result = UpdateDialogDataResult.DialogUpdated;
       }
       else
       {
@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
         }
         this.edtLength.Value = baseWallProperties.Length;
         this.edtHeight.Value = baseWallProperties.Height;
-        result = UpdateDialogDataResult.PageUpdated;
+        result = UpdateDialogDataResult.DialogUpdated;
       }
       this.updatingDialogData = false;
       return result;
@@ -302,7 +302,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       this.edtHeight.MinValue = 0.01;
       this.edtHeight.Name = "edtHeight";
       this.edtHeight.Value = 1.0;
-      this.edtHeight.ValueType = NumericValueType.Double;
+      this.edtHeight.ValueType = NumericValueType.Common;
       componentResourceManager.ApplyResources(this.lblHeight, "lblHeight");
       this.lblHeight.Name = "lblHeight";
       this.edtWidth.BackColor = Color.Transparent;
@@ -311,13 +311,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       this.edtWidth.MinValue = 0.01;
       this.edtWidth.Name = "edtWidth";
       this.edtWidth.Value = 1.0;
-      this.edtWidth.ValueType = NumericValueType.Double;
+      this.edtWidth.ValueType = NumericValueType.Common;
       this.edtLength.BackColor = Color.Transparent;
       componentResourceManager.ApplyResources(this.edtLength, "edtLength");
       this.edtLength.MinValue = 0.01;
       this.edtLength.Name = "edtLength";
       this.edtLength.Value = 1.0;
-      this.edtLength.ValueType = NumericValueType.Double;
+      this.edtLength.ValueType = NumericValueType.Common;
       componentResourceManager.ApplyResources(this.lblWidth, "lblWidth");
       this.lblWidth.Name = "lblWidth";
       componentResourceManager.ApplyResources(this.lblLength, "lblLength");
@@ -334,7 +334,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       this.btnTransfer.Name = "btnTransfer";
       this.btnTransfer.Click += this.btnTransfer_Click;
       this.prvLineProperties.BorderStyle = Border3DStyle.RaisedInner;
-      this.prvLineProperties.Cursor = Cursors.Hand;
+      this.prvLineProperties.Cursor = System.Windows.Forms.Cursors.Hand;
       componentResourceManager.ApplyResources(this.prvLineProperties, "prvLineProperties");
       this.prvLineProperties.Name = "prvLineProperties";
       componentResourceManager.ApplyResources(this.lblLineProperties, "lblLineProperties");

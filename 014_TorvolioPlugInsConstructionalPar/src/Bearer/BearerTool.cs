@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       {
         wallProps = new BaseWallProperties(typeof(BaseBearer), (int)wallType, true);
         CyDialogDefaultsEventArgs wallDefaultsArgs = new CyDialogDefaultsEventArgs();
-        wallDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogValues, wallProps)];
+        wallDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, wallProps)];
         wallProps.ReadDefaults(wallDefaultsArgs);
       }
       // A bearer needs at least one material so the page's material list and selector have an
@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       {
         layoutProps = new BaseLayoutProperties(typeof(BaseBearer), (int)wallType, true);
         CyDialogDefaultsEventArgs layoutDefaultsArgs = new CyDialogDefaultsEventArgs();
-        layoutDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogValues, layoutProps)];
+        layoutDefaultsArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, layoutProps)];
         layoutProps.ReadDefaults(layoutDefaultsArgs);
       }
       layoutProps.Materials.InstantiateVisuMaterials(true);
@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
     {
       // Redraw is switched off during the insert and switched back on in finally only if this call
       // turned it off.
-      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Redraw);
+      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Update);
       try
       {
         Vector2 vector = new Vector2(StartPoint);
@@ -105,9 +105,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
         double val2 = val + WallProps.Height;
         // A bottom board hangs under the storey level at the start point: its top is that level
         // and its bottom is one height lower.
-        if (WallProps.WallType == WallType.BearerBottomBoard)
+        if (WallProps.WallType == WallType.UnderBeam)
         {
-          val = storey.LevelAtPos(vector, StoryLevelType.Current, false) - WallProps.Height;
+          val = storey.LevelAtPos(vector, StoryLevelType.UnfinishedFloor, false) - WallProps.Height;
           val2 = val + WallProps.Height;
         }
         BaseBearer baseBearer = new BaseBearer(document, storey, new Vector3(vector, val), new Vector3(vector2, val), val, val2, basePropertiesCollList);
@@ -120,7 +120,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
           // A failed insert drops its undo entry and the half-inserted element so no broken bearer
           // stays; in sequenced mode the next bearer starts at this end point.
           document.DocUndoManager.RemoveOneEntry();
-          document.Remove(baseBearer, Document.UndoMode.NoUndo);
+          document.Remove(baseBearer, Document.UndoMode.None);
           if (theCursorType == WallTool.CursorType.TwoPointsSequenced)
           {
             Count = 1;
@@ -164,7 +164,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
           StartPoint = point;
         }
       }
-      return CyCore.Tools.Tool.Result.None;
+      return CyCore.Tools.Tool.Result.GoOn;
     }
   }
 }

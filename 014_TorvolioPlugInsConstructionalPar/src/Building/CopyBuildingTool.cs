@@ -17,7 +17,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.SceneGraph;
 using FenviVan.MelvaTix.Elements.Roof;
@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		{
 			this.settings = settings;
 			// The tool always runs exclusively, whatever exclusiveMode was passed in.
-			exclusivityMode = ExclusiveMode.eFull;
+			exclusivityMode = ExclusiveMode.Exclusive;
 			BFoilAEC bFoilAEC = this.foil as BFoilAEC;
 			startViewMap = viewMap;
 			if (bFoilAEC != null)
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				}
 				else
 				{
-					this.cursor = new CursorStandard(this, CursorStandard.CursorType.eCross);
+					this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
 				}
 				// convexHull can be null when no story outline and no element outline exists; this
 				// loop then throws.
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		protected override Result TransferPoint(Vector3 point)
 		{
 			base.TransferPoint(point);
-			UpdateAllViews(ViewUpdateReason.eNone);
+			UpdateAllViews(ViewUpdateReason.None);
 			// The first click with no start point only sets the reference point; the copy is made
 			// on the next click.
 			if (translationStart == (Vector3)null)
@@ -138,13 +138,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				optionsControl = new ToolMoveBuildingOptionsControl(this, withCopyOption: false, withAddOption: false, withMoveOption: true);
 				optionsControl.FocusMe = false;
 				cursor = new CursorBaseObject(this, objectsToCopy, translationStart);
-				UpdateAllViews(ViewUpdateReason.eFull);
-				return Result.eOk;
+				UpdateAllViews(ViewUpdateReason.InvalidateView);
+				return Result.GoOn;
 			}
-			UpdateAllViews(ViewUpdateReason.eNone);
+			UpdateAllViews(ViewUpdateReason.None);
 			// The second click copies and ends the tool.
 			Copy();
-			return Result.eTerminateTool;
+			return Result.Done;
 		}
 
 		public override Result OnMouseMove(object sender, MouseEventArgs e, IViewMapGeo viewMap)
@@ -172,13 +172,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		public override void OnDeactivate(Result result)
 		{
 			base.OnDeactivate(result);
-			UpdateAllViews(ViewUpdateReason.eSelection);
+			UpdateAllViews(ViewUpdateReason.SelectionChanged);
 		}
 
 		public override Result Finish(bool aborted)
 		{
 			Result result = base.Finish(aborted);
-			if (!aborted && result == Result.eTerminateTool)
+			if (!aborted && result == Result.Done)
 			{
 				Copy();
 			}
@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			{
 				return result;
 			}
-			return Result.eOk;
+			return Result.GoOn;
 		}
 
 		/// <summary>
@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			Poly2 result = null;
 			if (poly2List.Count > 0)
 			{
-				return new Poly2(new Poly3(poly2List.ConvexHull(), 0.0), AxisType.eZ);
+				return new Poly2(new Poly3(poly2List.ConvexHull(), 0.0), AxisType.ZAxis);
 			}
 			ViewMan2D viewMan2D = null;
 			foreach (IView view in settings.SourceDoc.Views)
@@ -249,17 +249,17 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		private void Copy()
 		{
 			StoryTransferProperties offsetInclusive = new StoryTransferProperties();
-			bool flag = settings.TargetDoc.DisableAllViewMans();
+			bool flag = settings.TargetDoc.DisableAllViewMans(ViewManEnableToggleFlags.None);
 			try
 			{
-				settings.TargetDoc.DocUndoManager.OpenEntry(UndoManager.UndoType.eRegisterExecution, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
+				settings.TargetDoc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
 				BEnvironment environment = AECManager.GetEnvironment(settings.TargetDoc);
 				// A new project reuses its existing current building; otherwise a fresh building
 				// is inserted and registered.
 				BBuilding bBuilding = settings.NewProject ? environment.CurrentBuilding : new BBuilding(settings.TargetDoc, environment);
 				if (!settings.NewProject)
 				{
-					settings.TargetDoc.Insert(bBuilding, environment.Foil, Document.UndoMode.eNoUndo);
+					settings.TargetDoc.Insert(bBuilding, environment.Foil, Document.UndoMode.None);
 					environment.AddBuilding(bBuilding);
 				}
 				Dictionary<BaseObject, Guid> dictionary = new Dictionary<BaseObject, Guid>();
@@ -423,7 +423,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				{
 					// Re-enables views on the tool's document, while DisableAllViewMans was called
 					// on TargetDoc.
-					document.EnableAllViewMans(newValue: true);
+					document.EnableAllViewMans(true);
 				}
 				document.IsModified = true;
 			}
@@ -455,9 +455,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 							{
 								continue;
 							}
-							if (baseObject2.IsMutableBy(Modifications.eTransform | Modifications.ePaste) || baseObject2.IsMutableBy(Modifications.eCreation | Modifications.eDeletion))
+							if (baseObject2.IsMutableBy(Modifications.Transform | Modifications.Copy) || baseObject2.IsMutableBy(Modifications.None | Modifications.Delete))
 							{
-								if (baseObject2.GetMutationParent(Modifications.eCreation | Modifications.eDeletion | Modifications.ePaste | Modifications.eTransform) == null)
+								if (baseObject2.GetMutationParent(Modifications.None | Modifications.Delete | Modifications.Copy | Modifications.Transform) == null)
 								{
 									objectsToCopy.Add(baseObject2);
 								}

@@ -3,15 +3,12 @@ using System.Drawing;
 using Torvolio.CyGUI.Base;
 using System.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Materials;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyMath;
 using Torvolio.CyCore.Views;
-using Torvolio.CyMath.Primitives;
 using Torvolio.CyGUI.Controls;
 using System.Windows.Forms.VisualStyles;
 using Infragistics.Win.UltraWinGrid;
-using Torvolio.CyCore.Tables;
 using Torvolio.PlugIns.ConstructionalParts.Resources;
 using Torvolio.CyGUI;
 using Torvolio.CaltaRa;
@@ -120,7 +117,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         {
             if (updatingDialogData == true)
             {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
             updatingDialogData = true;
             UpdateDialogDataResult Result;
@@ -147,7 +144,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     }
                 }
                 m_settings.MaximizeView = chkMaxView.Checked;
-                Result = UpdateDialogDataResult.Applyable;
+                Result = UpdateDialogDataResult.DataValidated;
              }
             else
             {
@@ -162,7 +159,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     chkNewProjekt.Checked = m_settings.ChangeProject;
                  }
                 this.chkMaxView.Checked = m_settings.MaximizeView;
-                Result = UpdateDialogDataResult.DialogChanged;
+                Result = UpdateDialogDataResult.DialogUpdated;
                 
             }
 
@@ -325,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numLevel.MinValue = -10000D;
             this.numLevel.Name = "numLevel";
             this.numLevel.Value = 0D;
-            this.numLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.numLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numLevel.ValueChanged += new System.EventHandler(this.CopyStorySettingsPage_OnDialogPageChanged);
             // 
             // lblLevel
@@ -362,7 +359,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numNewLevel.MinValue = -10000D;
             this.numNewLevel.Name = "numNewLevel";
             this.numNewLevel.Value = 0D;
-            this.numNewLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.numNewLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // label3
             // 

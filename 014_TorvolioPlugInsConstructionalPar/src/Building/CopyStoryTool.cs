@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             : base(settings.TargetDoc, settings.TargetView.ActiveFoil, undoText, cursor, exclusiveMode)
         {
             // Overrides the mode passed in, so the tool is always activated implicitly.
-            exclusivityMode = ExclusiveMode.implicitActivation;
+            exclusivityMode = ExclusiveMode.Nestable;
 
             startViewMap = settings.TargetView.ViewMap;
             story = sourceStory;
@@ -186,15 +186,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 startPoint = new Vector3(this.currentPoint);
 
                 optionsControl = new ToolMoveBuildingOptionsControl(this, false, false, true);
-                UpdateAllViews(ViewUpdateReason.RecalcLevel);
+                UpdateAllViews(ViewUpdateReason.InvalidateView);
                 cursor = new CursorBaseObject(this, objectsToCopy, startPoint);
-                UpdateAllViews(ViewUpdateReason.Draw);
-                return Result.proceed;
+                UpdateAllViews(ViewUpdateReason.InvalidateView);
+                return Result.GoOn;
             }
             else
             {
                 SaveCurrentPoint();
-                return Result.finished;
+                return Result.Done;
             }
         }
 
@@ -227,7 +227,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public override void OnDeactivate(Result result)
         {
             base.OnDeactivate(result);
-            UpdateAllViews(ViewUpdateReason.ToolDeactivation);
+            UpdateAllViews(ViewUpdateReason.ClearCursor);
         }
 
         #endregion
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 
             if (!aborted)
             {
-                if (result == Result.finished)
+                if (result == Result.Done)
                 {
                     SaveCurrentPoint();
                 }
@@ -259,7 +259,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             else
             {
-                return Result.proceed;
+                return Result.GoOn;
             }
         }
 
@@ -300,9 +300,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         if (aec.IsPartOfTree)
                             continue;
                     }
-                    if (o.IsMutableBy(Modifications.CopyPaste) || o.IsMutableBy(Modifications.Duplicate))
+                    if (o.IsMutableBy(Modifications.Copy) || o.IsMutableBy(Modifications.Copy))
                     {
-                        if (o.GetMutationParent(Modifications.CopyPaste | Modifications.Duplicate) != null) continue;
+                        if (o.GetMutationParent(Modifications.Copy | Modifications.Copy) != null) continue;
                         objectsToCopy.Add(o);
                     }
                 }
@@ -361,14 +361,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             BStory newStory = null;
             // Level view managers are switched off during the copy; they are switched back on in
             // finally only if this call disabled them.
-            bool result = settings.TargetDoc.DisableAllViewMans(ViewManEnableToggleFlags.ToggleLevelViewMans);
+            bool result = settings.TargetDoc.DisableAllViewMans(ViewManEnableToggleFlags.None);
 
             document = settings.TargetDoc; 
             try
             {
                 #region Check Target's Building, Level, and Foils
 
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.WriteAccessOpened,ResourceHelper.GetString("strBuildingSingular"));
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed,ResourceHelper.GetString("strBuildingSingular"));
                 StoryProperties clonedProperties = new StoryProperties();
 
                 clonedProperties.CopyValuesFrom(story.Props);
@@ -381,7 +381,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 if(!settings.ChangeProject || (settings.ChangeProject && settings.NewBuilding))
                 {
                     building = new BBuilding(document, @env);
-                    document.Insert(building, @env.Foil, Document.UndoMode.CanNotUndo);
+                    document.Insert(building, @env.Foil, Document.UndoMode.None);
 
                     @env.AddBuilding(building);
                     @env.CurrentBuilding = building;

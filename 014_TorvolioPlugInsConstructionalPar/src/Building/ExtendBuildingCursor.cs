@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Display;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
@@ -11,7 +10,6 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Textures;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
@@ -206,7 +204,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                 if (baseObject4 is BaseRoofSection baseRoofSection)
                                 {
                                     var flag7 = false;
-                                    var referenceEdge = ((CyAEC.Elements.Roof.RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge;
+                                    var referenceEdge = ((CaltaRa.Elements.Roof.RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge;
                                     var line2 = new Line3(referenceEdge);
                                     var flag8 = tool.ChooseRect.IsPointInside(referenceEdge.p1, true, true);
                                     if (flag8)
@@ -328,7 +326,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                         if (baseObject4 is BaseRoofSection baseRoofSection)
                                         {
                                             var flag5 = false;
-                                            var referenceEdge = ((CyAEC.Elements.Roof.RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge;
+                                            var referenceEdge = ((CaltaRa.Elements.Roof.RoofSection) baseRoofSection.SectionProperties.Data).ReferenceEdge;
                                             var line2 = new Line3(referenceEdge);
                                             var flag6 = tool.ChooseRect.IsPointInside(referenceEdge.p1, true, true);
                                             if (flag6)

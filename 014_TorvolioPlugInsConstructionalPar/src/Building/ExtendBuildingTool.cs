@@ -2,14 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Torvolio.CaltaRa;
-using Torvolio.CaltaRa.Display;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Model;
-using Torvolio.CaltaRa.PlugIn;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Display;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI;
@@ -18,8 +15,6 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
-using FenviVan.MelvaTix.Elements.Ceiling;
-using FenviVan.MelvaTix.Elements.Floor;
 using FenviVan.MelvaTix.Elements.Roof;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Building
@@ -65,7 +60,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         /// </summary>
         public ExtendBuildingTool(IViewMap viewMap, Document doc, BFoil foil, string undoText, CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode, int nPoints, RectType rectType, bool showOptionsControl, ChooseType chooseType) : base(doc, foil, undoText, cursor, exclusiveMode, nPoints, rectType)
         {
-            exclusivityMode = ExclusiveMode.emNone;
+            exclusivityMode = ExclusiveMode.Nestable;
             // Only objects of exactly these types are picked; the check compares the exact runtime
             // type, so subclasses do not match.
             reshapeableTypes.Add(typeof(BaseWall));
@@ -123,13 +118,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         var value2 = value.AddedToPoint(Points[0].GetDistanceTo(Points[1]), vector);
                         // The new corner takes the z of point 3.
                         chooseRect.Points.Add(new Vector3(value2, Points[2].z));
-                        result = Result.rOK;
+                        result = Result.GoOn;
                         CollectHittedObjects();
                         var flag3 = hittedObjects.Count == 0;
                         if (flag3)
                         {
                             // An empty pick ends the tool at once, since there is nothing to move.
-                            result = Result.rFinish;
+                            result = Result.Done;
                         }
                     }
 
@@ -154,7 +149,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     if (flag6)
                     {
                         ApplyTranslation();
-                        result = Result.rFinish;
+                        result = Result.Done;
                     }
                 }
                 catch (BaseException)
@@ -162,12 +157,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 }
                 catch (Exception ex)
                 {
-                    Logging.Log(this, "TransferPoint", ex, LoggingType.ltError);
+                    Logging.Log(this, "TransferPoint", ex, LoggingType.Error);
                 }
             }
             else
             {
-                result = Result.rOK;
+                result = Result.GoOn;
             }
 
             return result;
@@ -201,7 +196,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public override Result Finish(bool aborted)
         {
             var result = base.Finish(aborted);
-            var flag = !aborted && result == Result.rFinish;
+            var flag = !aborted && result == Result.Done;
             if (flag)
             {
                 ApplyTranslation();
@@ -398,7 +393,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                                 var reshapeable = baseObject3 as IReshapeable;
                                                 var flag6 = reshapeable != null;
                                                 // Objects that refuse translation are never picked.
-                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Translation))
+                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Move))
                                                 {
                                                     var geometricData = reshapeable.GeometricData;
                                                     var flag7 = geometricData != null;
@@ -496,11 +491,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             else
             {
-                UpdateAllViews(ViewUpdateReason.urName);
+                UpdateAllViews(ViewUpdateReason.ChangeInView);
                 // The new cursor gets the reference point and the lowest level found when picking.
                 var extendBuildingCursor = new ExtendBuildingCursor(this, Points[3], minLevel);
                 cursor = extendBuildingCursor;
-                UpdateAllViews(ViewUpdateReason.urAll);
+                UpdateAllViews(ViewUpdateReason.InvalidateView);
             }
         }
 

@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             : base(doc, foil, undoText, cursor, exclusiveMode, false)
         {
             this.copy = copy;
-            this.exclusivityMode = ExclusiveMode.MapOnly;
+            this.exclusivityMode = ExclusiveMode.Nestable;
             this.startViewMap = viewMap;
 
             var foilAEC = this.foil as BFoilAEC;
@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 
                 this.CalculateBoundingContours();
 
-                this.cursor = new CursorStandard(this, CursorStandard.CursorType.ArrowSmall);
+                this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
             }
         }
 
@@ -68,13 +68,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             // No contours means the constructor found no AEC foil, so there is nothing to mirror.
             if (this.boundingContours == null)
             {
-                return Result.Error;
+                return Result.GoOn;
             }
 
             // The axis needs two points; the first click only fixes StartPoint.
             if (this.Count <= 1)
             {
-                return Result.Error;
+                return Result.GoOn;
             }
 
             // baseAxis is the unit normal of the picked line and referencePoint its midpoint, e.g.
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 this.MirrorLocal();
             }
 
-            return Result.End;
+            return Result.Done;
         }
 
         public override void SetStatusbarText()
@@ -184,10 +184,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 // Only building creation and the copied hierarchy share this undo entry; stories
                 // and foils are inserted with NoUndo, and the entry is closed before the mirror
                 // and post-processing run.
-                this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Normal, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
+                this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
                 var environment = AECManager.GetEnvironment(this.document);
                 BBuilding newBuilding = new BBuilding(this.document, environment);
-                this.document.Insert(newBuilding, environment.Foil, Document.UndoMode.UndoEnabled);
+                this.document.Insert(newBuilding, environment.Foil, Document.UndoMode.CreateItem);
                 environment.AddBuilding(newBuilding);
 
                 Dictionary<BaseObject, Guid> changes = new Dictionary<BaseObject, Guid>();
@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     newStoryProperties.Parent = newBuilding;
                     var newStory = new BStory(this.document, newBuilding, newStoryProperties, newStoryProperties.Level, false);
                     newBuilding.AddStory(newStory);
-                    this.document.Insert(newStory, newBuilding.Foil, Document.UndoMode.NoUndo);
+                    this.document.Insert(newStory, newBuilding.Foil, Document.UndoMode.None);
 
                     foreach (var foilObject in originalStory.Foils.BaseObjectList)
                     {
@@ -267,13 +267,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         // Snapshot of the foil contents taken before inserting the foil, so
                         // measurement lines added afterwards are not iterated.
                         var objectCollection = new BaseObjectCollList(newFoil.BaseObjectList);
-                        this.document.Insert(newFoil, null, Document.UndoMode.NoUndo);
+                        this.document.Insert(newFoil, null, Document.UndoMode.None);
                         foreach (var newFoilObject in objectCollection)
                         {
                             var measurement = newFoilObject as BMeasure;
                             if (measurement != null)
                             {
-                                measurement.InsertLines(Document.UndoMode.NoUndo);
+                                measurement.InsertLines(Document.UndoMode.None);
                             }
                         }
                     }
@@ -325,9 +325,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     {
                         // Measurement lines are removed and rebuilt so they follow the mirrored
                         // geometry.
-                        measurement.RemoveLines(Document.UndoMode.NoUndo);
+                        measurement.RemoveLines(Document.UndoMode.None);
                         measurement.CreateLines(null);
-                        measurement.InsertLines(Document.UndoMode.NoUndo);
+                        measurement.InsertLines(Document.UndoMode.None);
                     }
 
                     var opening = newObject as BaseOpening;

@@ -44,7 +44,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public MoveStoryTool(IViewMap viewMap, Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, bool withReferencePoint)
             : base(doc, foil, undoText, cursor, exclusiveMode)
         {
-            this.exclusivityMode = ExclusiveMode.MapOnly;
+            this.exclusivityMode = ExclusiveMode.Nestable;
             this.startViewMap = viewMap;
 
             if (this.foil is BFoilAEC)
@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 }
                 else
                 {
-                    this.cursor = new CursorStandard(this, CursorStandard.CursorType.Arrow);
+                    this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
                 }
             }
         }
@@ -87,13 +87,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 this.UpdateAllViews(ViewUpdateReason.ObjectManipulation);
                 this.cursor = new CursorBaseObject(this, this.objects, this.startPoint);
 
-                this.UpdateAllViews(ViewUpdateReason.ChangeMouseCursor);
-                return Result.Error;
+                this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+                return Result.GoOn;
             }
 
             this.Move();
             this.UpdateAllViews(ViewUpdateReason.ObjectManipulation);
-            return Result.End;
+            return Result.Done;
         }
 
         public override Result OnMouseMove(object sender, System.Windows.Forms.MouseEventArgs e, IViewMapGeo viewMap)
@@ -130,14 +130,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 
             if (!aborted)
             {
-                if (result == Result.End)
+                if (result == Result.Done)
                 {
                     this.Move();
                 }
             }
 
             // A non-aborted finish always reports Error, even after a successful Move.
-            return aborted ? result : Result.Error;
+            return aborted ? result : Result.GoOn;
         }
 
         /// <summary>

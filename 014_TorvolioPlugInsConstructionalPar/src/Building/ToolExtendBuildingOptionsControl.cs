@@ -8,10 +8,7 @@ using Torvolio.CyCore;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Geometry.Solids;
 using System.Drawing;
-using Torvolio.CyMath.Geo3D.FittingObjects.Wall;
-using Torvolio.PrilaZo.GUI;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Building
 {
@@ -261,7 +258,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 // stack.
                 Tool.Result result = ParentTool.Finish(false);
                 ToolStack toolStack = ParentTool.Document.ToolStack;
-                if ((toolStack != null) && (result != Tool.Result.CANCEL) && (result != Tool.Result.ERROR))
+                if ((toolStack != null) && (result != Tool.Result.Abort) && (result != Tool.Result.GoOn))
                 {
                     toolStack.Pop(result);
                 }
@@ -325,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numDX.MinValue = -100D;
             this.numDX.Name = "numDX";
             this.numDX.Value = 1;
-            this.numDX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.LengthValue;
+            this.numDX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDX.ValueChanging += new System.EventHandler(this.numDX_ValueChanging);
             this.numDX.ValueChanged += new System.EventHandler(this.numDX_ValueChanged);
             // 
@@ -342,7 +339,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numDY.MinValue = -100D;
             this.numDY.Name = "numDY";
             this.numDY.Value = 1;
-            this.numDY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.LengthValue;
+            this.numDY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDY.ValueChanging += new System.EventHandler(this.numDY_ValueChanging);
             this.numDY.ValueChanged += new System.EventHandler(this.numDY_ValueChanged);
             // 
@@ -353,7 +350,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numDZ.MinValue = -100D;
             this.numDZ.Name = "numDZ";
             this.numDZ.Value = 1;
-            this.numDZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.LengthValue;
+            this.numDZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             this.numDZ.ValueChanging += new System.EventHandler(this.numDZ_ValueChanging);
             this.numDZ.ValueChanged += new System.EventHandler(this.numDZ_ValueChanged);
             // 

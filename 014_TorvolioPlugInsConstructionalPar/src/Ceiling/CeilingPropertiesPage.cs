@@ -111,11 +111,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     {
       // Guards against re-entry from control change events raised while values are being copied.
       if(updatingDialogData)
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
 
       var data = Data as Torvolio.CaltaRa.Elements.Ceiling.BaseCeilingProperties;
       if(data == null)
-        return UpdateDialogDataResult.NoChanges;
+        return UpdateDialogDataResult.NoOperation;
 
       updatingDialogData = true;
 
@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
         data.UseMaterialFillProps = chkUseMaterialFillProps.Checked;
         if(layoutProperties != null)
           layoutProperties.AdjustLayout(data.Thickness);
-        rslt = UpdateDialogDataResult.DataUpdated;
+        rslt = UpdateDialogDataResult.DataValidated;
       }
       else
       {
@@ -167,7 +167,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
       // Same fixed-top rule as in UpdateDialogData, applied while the user types.
       if(blockEdit)
         edtLevel.Value = offset - edtHeight.Value;
-      OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.ObjectGraphicsPropertiesChanged));
+      OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged));
     }
 
     private void InitializeControls()
@@ -203,7 +203,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
       this.lblLevel = new System.Windows.Forms.Label();
       this.grpRepresentation = new System.Windows.Forms.GroupBox();
       this.chkUseMaterialFillProps = new System.Windows.Forms.CheckBox();
-      this.aecMaterialSelector = new CyAEC.Materials.AECMaterialSelector();
+      this.aecMaterialSelector = new CaltaRa.Materials.AECMaterialSelector();
       this.lblLineProperties = new System.Windows.Forms.Label();
       this.prvLineProperties = new CyGUI.Drawing.LinePropertiesPreview();
       this.textureTransformSelector = new CyCore.Graphics3D.TextureTransformSelector();

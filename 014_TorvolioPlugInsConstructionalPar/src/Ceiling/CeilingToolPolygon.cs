@@ -1,6 +1,7 @@
 using System;
 using System.Windows.Forms;
 using Torvolio.CyCore;
+using Application = Torvolio.CyCore.Application;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
@@ -12,8 +13,8 @@ using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Util;
 
+using static Torvolio.CyMath.Util;
 namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
 {
   /// <summary>
@@ -27,8 +28,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     public CeilingToolPolygon(Document doc,
                               BFoil foil,
                               string undoText,
-                              Cursors.Cursor cursor,
-                              Tools.Tool.ExclusiveMode exclusiveMode):
+                              CyCore.Cursors.Cursor cursor,
+                              CyCore.Tools.Tool.ExclusiveMode exclusiveMode):
       base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Closed)
     {
       baseProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseCeiling), 0);
@@ -65,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
         Finish();
         // Points are cleared so the tool stays active for the next polygon.
         Poly.Points.Clear();
-        return Result.OK;
+        return Result.GoOn;
       }
       return rslt;
     }
@@ -73,14 +74,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     protected override Result TransferPoint(Vector3 point)
     {
       var rslt = base.TransferPoint(point);
-      if(rslt == Result.Finish)
+      if(rslt == Result.Done)
       {
         // Duplicate points from repeated clicks are removed before the polygon is turned into a
         // ceiling profile.
         Poly.RemoveDuplicates();
         Finish();
         Poly.Points.Clear();
-        return Result.OK;
+        return Result.GoOn;
       }
       return rslt;
     }
@@ -88,11 +89,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
     {
       var rslt = base.OnKeyDown(sender, e, viewMap);
-      if(rslt == Result.Finish)
+      if(rslt == Result.Done)
       {
         Finish();
         Poly.Points.Clear();
-        return Result.OK;
+        return Result.GoOn;
       }
       return rslt;
     }

@@ -1,6 +1,7 @@
 using System;
 using System.Windows.Forms;
 using Torvolio.CyCore;
+using Application = Torvolio.CyCore.Application;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
@@ -26,9 +27,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     public CeilingToolRectangle(Document doc,
                                 BFoil foil,
                                 string undoText,
-                                Cursors.Cursor cursor,
-                                Tools.Tool.ExclusiveMode exclusiveMode):
-      base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolRectangle.RectType.Coord)
+                                CyCore.Cursors.Cursor cursor,
+                                CyCore.Tools.Tool.ExclusiveMode exclusiveMode):
+      base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolRectangle.RectType.Unconstrained)
     {
       // Corners snap to object vertices and edges.
       this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Edge;
@@ -65,14 +66,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     protected override Result TransferPoint(Vector3 point)
     {
       var rslt = base.TransferPoint(point);
-      if(rslt == Result.Finish)
+      if(rslt == Result.Done)
       {
         Finish();
         // The point list and count are both reset so the next rectangle starts from its first
         // corner.
         this.Points.Clear();
         this.Count = 0;
-        return Result.OK;
+        return Result.GoOn;
       }
       return rslt;
     }

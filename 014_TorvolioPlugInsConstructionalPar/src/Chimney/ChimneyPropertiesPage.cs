@@ -10,16 +10,11 @@ using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Graphics;
-using Torvolio.CyCore.V2D.Forms;
 using Torvolio.CySolid;
 using Torvolio.CyMath;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Modules;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V2D.Collections;
-using Torvolio.PrilaZo.Reflection;
 using Torvolio.CyCore.Tools;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
@@ -224,11 +219,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
 
             BaseChimneyProperties props = this.Data as BaseChimneyProperties;
             if (props == null)
-                return UpdateDialogDataResult.NotSupported;
+                return UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
@@ -266,7 +261,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
                 props.UseSymbol = chkWithSymbol.Checked;
 
-                result = UpdateDialogDataResult.UpdateObject;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -286,7 +281,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
                 chkWithSymbol.Checked = props.UseSymbol;
 
-                result = UpdateDialogDataResult.UpdateDialog;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
 
             UpdateUI();
@@ -332,9 +327,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             
             try
             {
-                CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Symbol3D);
+                CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Symbol);
                 // The file dialog starts in the default folder registered for 3D symbols.
-                dlg.InitialFolder = new FileSystemFolder(IOManager.IORegistry[CyFileType.Symbol3D].DefaultPaths.GetDefaultPath());
+                dlg.InitialFolder = new FileSystemFolder(IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetDefaultPath());
                 if (dlg.ShowDialog() == DialogResult.OK)
                 {
                     props.SymbolFile = dlg.ChosenFile;
@@ -350,7 +345,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             catch (Exception x)
             {
                 // Errors from loading a symbol are only logged, and the dialog stays open.
-                Logging.Log(this, "btnLoadSymbol_Click", x, LoggingType.Debugging);
+                Logging.Log(this, "btnLoadSymbol_Click", x, LoggingType.Debug);
             }
         }
 
@@ -523,7 +518,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             this.edtHeightAboveRidge.MaxValue = 10D;
             this.edtHeightAboveRidge.Name = "edtHeightAboveRidge";
             this.edtHeightAboveRidge.Value = 1D;
-            this.edtHeightAboveRidge.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
+            this.edtHeightAboveRidge.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtDepth
             // 
@@ -531,7 +526,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             resources.ApplyResources(this.edtDepth, "edtDepth");
             this.edtDepth.Name = "edtDepth";
             this.edtDepth.Value = 1D;
-            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
+            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtWidth
             // 
@@ -539,7 +534,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             resources.ApplyResources(this.edtWidth, "edtWidth");
             this.edtWidth.Name = "edtWidth";
             this.edtWidth.Value = 1D;
-            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
+            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // label5
             // 
@@ -558,7 +553,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             this.edtHeightFixed.MinValue = 0.01D;
             this.edtHeightFixed.Name = "edtHeightFixed";
             this.edtHeightFixed.Value = 1D;
-            this.edtHeightFixed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
+            this.edtHeightFixed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // optHeightFixed
             // 
@@ -676,7 +671,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             this.edtFlueDimension.MinValue = 0.01D;
             this.edtFlueDimension.Name = "edtFlueDimension";
             this.edtFlueDimension.Value = 1D;
-            this.edtFlueDimension.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
+            this.edtFlueDimension.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblDiameter
             // 

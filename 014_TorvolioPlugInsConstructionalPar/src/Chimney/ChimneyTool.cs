@@ -4,29 +4,19 @@ using System.Windows.Forms;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.BLib;
 using Torvolio.CyCore.Collections;
-using Torvolio.CyCore.Graphics;
 using Torvolio.CyCore.Graphics3D;
-using Torvolio.CyCore.Modules;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Views;
 using Torvolio.CyCore.V2D;
-using Torvolio.CyCore.V2D.Forms;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Common;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Settings;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Converters;
-using Torvolio.CyMath.Geometry;
 using Torvolio.CySolid;
-using Torvolio.CyMath.Extruding;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Visualization;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Chimney;
@@ -45,7 +35,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         public ChimneyTool(Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
             : base(doc, foil, undoText, cursor, exclusiveMode)
         {
-            adjustAtObjectFlags = SnapOnObjectFlags.UprightObject;
+            adjustAtObjectFlags = SnapOnObjectFlags.Object;
             
             BasePropertiesCollList baseProperties = CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseChimney));
 
@@ -55,7 +45,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
                 baseProperties.Add(new BaseChimneyProperties(true));
 
             cursoringObject = new BaseChimney(document, null, baseProperties);
-            cursoringObject.AddToggleOffsets(toggleOffsets, toggles);
+            cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.Twist | Modifications.Scale);
 
             UpdateCursor();
         }
@@ -81,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
             // View updates are switched off during the insert and switched back on in finally, but
             // only if this call was the one that disabled them.
-            bool viewManState = document.DisableAllViewMans(ViewManEnableToggleFlags.Curturing);
+            bool viewManState = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
             try
             {
                 currentPoint = currentPoint + this.ToggleOffset;
@@ -101,7 +91,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
                     document.EnableAllViewMans(true);
             }
 
-            return Result.Ok;
+            return Result.GoOn;
         }
 
         public override void OnDeactivate(Result result)
@@ -124,7 +114,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             {               
                 cursoringObject.ApplyDataToObject(Properties, null);
                 ResetToggleOffsets();
-                cursoringObject.AddToggleOffsets(toggleOffsets, toggles);
+                cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.Twist | Modifications.Scale);
                 
                 UpdateCursor();                
             }
@@ -140,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
             if (cStandard != null)
             {
-                cStandard.TypeOfCursor = CursorStandard.CursorType.Cursor3D;
+                cStandard.TypeOfCursor = CursorStandard.CursorType.CrossWire;
                 cStandard.Lines3DClear();
                 cStandard.Cursor3D = cursoringObject.GetVisualizationObject();
 

@@ -4,14 +4,11 @@ using System.Collections;
 using System.Collections.Generic;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Windows.Forms;
-using Torvolio.PrilaZo.FileSystem;
-using Torvolio.PrilaZo.DateTimeUtils;
 using Torvolio.CyCore;
+using Application = Torvolio.CyCore.Application;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Tools.Relative;
-using Torvolio.CyCore.Graphics;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
@@ -46,8 +43,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
     public ChimneyToolRelative(Document doc,
                                BFoil          foil,
                                string         undoText,
-                               Cursors.Cursor cursor,
-                               Tools.Tool.ExclusiveMode exclusiveMode):
+                               CyCore.Cursors.Cursor cursor,
+                               CyCore.Tools.Tool.ExclusiveMode exclusiveMode):
       base(doc, foil, undoText, cursor, exclusiveMode)
     {
       BasePropertiesCollList baseProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseChimney), 0);
@@ -77,7 +74,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
       // Reset on every result so only a cancel or abort from the nested tool ends this tool on its
       // next activation.
       finish = false;
-      if(result == Result.Cancel || result == Result.Abort)
+      if(result == Result.Abort || result == Result.Abort)
       {
         finish = true;
         return;
@@ -114,7 +111,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
       {
         // After a cancel or abort the views are refreshed and this tool removes itself from the
         // stack.
-        Document.UpdateAllViews(ViewUpdateReason.InsertingObjects, currentViewMap);
+        Document.UpdateAllViews(ViewUpdateReason.InvalidateView, currentViewMap);
         Document.ToolStack.Pop(Result.Abort);
       }
     }
@@ -270,7 +267,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         document.ToolStack.Push( ntp, true);
       }
 
-      return Result.OK;
+      return Result.GoOn;
     }
 
     public override void OnDeactivate(Result result)
@@ -303,7 +300,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
       {
         // The cursor shows the preview chimney as a 3D object plus the face outlines of each of
         // its solids.
-        _cursor.TypeOfCursor   = CursorStandard.CursorType.Traffic;
+        _cursor.TypeOfCursor   = CursorStandard.CursorType.CrossWire;
         _cursor.Lines3DClear();
         _cursor.Cursor3D       = cursoringObject.GetVisualizationObject();
         foreach(Solid s in cursoringObject.Solids)

@@ -13,7 +13,6 @@ using Torvolio.CyMath.Geo3D;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
-using FenviVan.MelvaTix.Elements.Ceiling;
 using FenviVan.MelvaTix.Elements.Roof;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Cursors
@@ -58,7 +57,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Cursors
                 // Moves the copy so its centre sits on the mouse point; the stored contour itself
                 // is never moved.
                 poly.Translate(point - poly.GetCenter());
-                cursorType = CursorType.ccrNone;
+                cursorType = CursorType.None;
                 Lines3DAddPoly(poly);
                 // Lines3D already holds world positions, so the base draw gets a zero offset.
                 base.Draw(graphics, viewMap, new Vector3());

@@ -1,19 +1,11 @@
 using System;
 
-using Torvolio.Tool.CommandHandler;
-using Torvolio.Data.Attributes;
 using Torvolio.CyGUI.Base;
 
-using Torvolio.PrilaZo.Strings;
 
-using Torvolio.CyCore.Base;
-using Torvolio.CyCore.Elements;
 using Torvolio.CyCore.Graphics3D;
-using Torvolio.CyCore.Layers;
 
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Area;
-using Torvolio.CaltaRa.Elements.Area.Drawing;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Floor;
 using Torvolio.CaltaRa.Elements.Layer;
@@ -23,7 +15,6 @@ using Torvolio.CyGUI.Drawing;
 
 using Torvolio.CyMath;
 
-using PropTags = Torvolio.PlugIns.ConstructionalParts.ConstructionalPartsResourceIds.ConstructionalParts.Floor.Tags;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Floor
 {
@@ -155,11 +146,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 			// This is a re-entry guard: it is set while this method or the material selector is
 			// pushing values, so control events raised then are ignored.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoError;
+				return UpdateDialogDataResult.DataValidated;
 
 			BaseFloorProperties floorProps = base.Data as BaseFloorProperties;
 			if (floorProps == null)
-				return UpdateDialogDataResult.ErrorSetData;
+				return UpdateDialogDataResult.DataInvalid;
 
 			// Setting edtHeight below raises edtHeight_TextChanged, which adjusts the layout
 			// again; the flag keeps the nested calls from writing back half-loaded values.
@@ -177,7 +168,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 				if (this._uiLayoutProps != null)
 					this._uiLayoutProps.AdjustLayout(floorProps.Thickness);
 				
-				res = UpdateDialogDataResult.Success;
+				res = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -190,7 +181,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 					this.edtHeight.Value = floorProps.Thickness;
 				this.chkCreateInnerCladding.Checked = floorProps.BuildInternalCladding;
 				this.chkUseMaterialFillProps.Checked = floorProps.UseMaterialFillProps;
-				res = UpdateDialogDataResult.DataUpdated;
+				res = UpdateDialogDataResult.DataValidated;
 			}	
 			this.updatingDialogData = false;
 			return res;
@@ -309,7 +300,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 			this.edtHeight.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.edtHeight, "edtHeight");
 			this.edtHeight.Name = "edtHeight";
-			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Positive;
+			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// edtLevel
 			// 
@@ -317,7 +308,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 			this.edtLevel.Editable = false;
 			resources.ApplyResources(this.edtLevel, "edtLevel");
 			this.edtLevel.Name = "edtLevel";
-			this.edtLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Positive;
+			this.edtLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
 			// 
 			// lblHeight
 			// 

@@ -1,7 +1,6 @@
 using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CyCore.BCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyGUI.Base;
@@ -86,7 +85,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtThickness.MaxValue = 10.0;
       this.edtThickness.MinValue = 0.001;
       this.edtThickness.Name = "edtThickness";
-      this.edtThickness.ValueType = NumericValueType.PositiveValue;
+      this.edtThickness.ValueType = NumericValueType.Common;
       resourceManager.ApplyResources((object) this.lblThickness, "lblThichness");
       this.lblThickness.Name = "lblThichness";
       this.edtLevel.BackColor = Color.Transparent;
@@ -94,7 +93,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtLevel.MaxValue = 1000.0;
       this.edtLevel.MinValue = -1000.0;
       this.edtLevel.Name = "edtLevel";
-      this.edtLevel.ValueType = NumericValueType.PositiveValue;
+      this.edtLevel.ValueType = NumericValueType.Common;
       resourceManager.ApplyResources((object) this.lblLevel, "lblLevel");
       this.lblLevel.Name = "lblLevel";
       this.grpRepresentation.Controls.Add((Control) this.lblMaterial);
@@ -110,7 +109,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.aecMaterialSelector.Name = "aecMaterialSelector";
       resourceManager.ApplyResources((object) this.lblLineProperties, "lblLineProperties");
       this.lblLineProperties.Name = "lblLineProperties";
-      this.prvLineProperties.Cursor = Cursors.Hand;
+      this.prvLineProperties.Cursor = System.Windows.Forms.Cursors.Hand;
       resourceManager.ApplyResources((object) this.prvLineProperties, "prvLineProperties");
       this.prvLineProperties.Name = "prvLineProperties";
       this.prvLineProperties.PropertiesChanged += new PropertiesChangedEventHandler(this.OnLinePropertiesChanged);
@@ -182,10 +181,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       // Writing the editors can raise change events that call back in here; the flag turns that
       // call into a no-op.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
       BaseFoundationProperties data = this.Data as BaseFoundationProperties;
       if (data == null)
-        return UpdateDialogDataResult.Failed;
+        return UpdateDialogDataResult.DataInvalid;
       this.updatingDialogData = true;
       UpdateDialogDataResult updateDialogDataResult;
       if (updateDialogData)
@@ -195,7 +194,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         // The layout is resized to the new thickness so both stay in agreement.
         if (this.layoutProperties != null)
           this.layoutProperties.AdjustLayout(data.Thickness);
-        updateDialogDataResult = UpdateDialogDataResult.DataChanged;
+        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
       }
       else
       {
@@ -209,7 +208,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         else
           this.edtThickness.Value = data.Thickness;
         this.edtLevel.Value = data.Level;
-        updateDialogDataResult = UpdateDialogDataResult.Updated;
+        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
       }
       this.updatingDialogData = false;
       return updateDialogDataResult;

@@ -10,7 +10,7 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements.Layer;
@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       // can still place elements.
       if (list.Count == 0)
       {
-        Logging.Log(this, "FoundationToolRectangle", "No base properties registered!", LoggingType.WARNING);
+        Logging.Log(this, "FoundationToolRectangle", "No base properties registered!", LoggingType.Warning);
         list.Add(new BaseFoundationProperties(type, true));
         list.Add(new BaseLayoutProperties(typeof(BaseFoundation), 0, true));
       }
@@ -90,7 +90,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     void DrawBase()
     {
       // init view for instantiation
-      UpdateAllViews(ViewUpdateReason.CYUPDATE_2DALL);
+      UpdateAllViews(ViewUpdateReason.InvalidateView);
 
       ViewMan2D vm = currentViewMap.ViewMan as ViewMan2D;
       if (vm == null) 
@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       
       switch (Type)
       {
-        case CircleType.CIRCLE_2P_DIAMETER:
+        case CircleType.CenterDiameter:
           {
             // The first point is the centre here and the distance to the second is the radius;
             // with points (0,0) and (3,4) the radius is 5.
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
             document.Insert(foundation, foil, undoText);
             break;
           }
-        case CircleType.CIRCLE_2P_RADIUS:
+        case CircleType.CenterRadius:
           {
             // The two points span a diameter: with (0,0) and (6,0) the centre is (3,0) and the
             // radius 3.
@@ -123,7 +123,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
             document.Insert(foundation, foil, undoText);
             break;
           }
-        case CircleType.CIRCLE_3P:
+        case CircleType.ThreePointsToCircle:
           {
             // Points are mapped into view coordinates so the three-point centre is solved in the
             // view plane, then mapped back to world coordinates.
@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         Count = 0;
       }
 
-      return Tool.Result.CONTINUE;
+      return Tool.Result.GoOn;
     }
   }
 }

@@ -8,7 +8,7 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using System;
 using System.Windows.Forms;
@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       {
         this.InsertFoundation();
         this.Poly.Points.Clear();
-        return Tool.Result.Success;
+        return Tool.Result.Done;
       }
       return result;
     }
@@ -80,13 +80,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     protected override Tool.Result TransferPoint(Vector3 point)
     {
       Tool.Result result = base.TransferPoint(point);
-      if (result == Tool.Result.Finished)
+      if (result == Tool.Result.Done)
       {
         // Repeated points are removed first so the closed outline has no zero-length edges.
         this.Poly.RemoveDuplicates();
         this.InsertFoundation();
         this.Poly.Points.Clear();
-        return Tool.Result.Success;
+        return Tool.Result.Done;
       }
       return result;
     }
@@ -94,11 +94,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     public override Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
     {
       Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-      if (result == Tool.Result.Finished)
+      if (result == Tool.Result.Done)
       {
         this.InsertFoundation();
         this.Poly.Points.Clear();
-        return Tool.Result.Success;
+        return Tool.Result.Done;
       }
       return result;
     }
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     {
       // View updates are paused during insertion and turned back on only if this call was the one
       // that turned them off.
-      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.UserInterface);
+      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.None);
       try
       {
         Poly2 polyData = new Poly2(this.Poly, AxisType.XY);

@@ -8,7 +8,7 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
-using Torvolio.CyMath.Util;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using System;
 
@@ -27,10 +27,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       string undoText,
       FoundationType type,
       Tool.ExclusiveMode exclusiveMode)
-      : base(doc, foil, undoText, (Torvolio.CyCore.Cursors.Cursor) null, exclusiveMode, 2, ToolRectangle.RectType.Free)
+      : base(doc, foil, undoText, (Torvolio.CyCore.Cursors.Cursor) null, exclusiveMode, 2, ToolRectangle.RectType.Unconstrained)
     {
       // Snapping takes in both the inside and the rim of existing boxes.
-      this.adjustAtObjectFlags = Tool.SnapOnObjectFlags.BoxInterior | Tool.SnapOnObjectFlags.BoxRim;
+      this.adjustAtObjectFlags = Tool.SnapOnObjectFlags.Face | Tool.SnapOnObjectFlags.Edge;
       this.basePropertiesList = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof (BaseFoundation), 0);
       if (this.basePropertiesList.Count == 0)
       {
@@ -59,20 +59,20 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     protected override Tool.Result TransferPoint(Vector3 point)
     {
       Tool.Result result = base.TransferPoint(point);
-      if (result == Tool.Result.Finished)
+      if (result == Tool.Result.Done)
       {
         this.InsertFoundation();
         this.Points.Clear();
         // The point count is reset together with the points so the next rectangle starts fresh.
         this.Count = 0;
-        return Tool.Result.Success;
+        return Tool.Result.Done;
       }
       return result;
     }
 
     private void InsertFoundation()
     {
-      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.UserInterface);
+      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.None);
       try
       {
         Poly2 polyData = new Poly2();

@@ -48,7 +48,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         this.wallProps = new BaseStripFoundationProperties(typeof (BaseStripFoundationProperties), 10, true);
 
         CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.UNDEFINED, wallProps)];
+        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, wallProps)];
         wallProps.ReadDefaults(e);
       }
 
@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         this.layoutProps = new BaseLayoutProperties(typeof (BaseStripFoundation), 10, true);
 
         CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.UNDEFINED, layoutProps)];
+        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, layoutProps)];
         layoutProps.ReadDefaults(e);
       }
       // Instantiate PerVisuMaterials
@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     {
       // View updates are switched off while the element is built and inserted, and the finally
       // block switches them back on only if this call turned them off.
-      bool viewsDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.UPDATE_VIEWS);
+      bool viewsDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Update);
 
       try
       {
@@ -151,7 +151,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         {
           // Something fails during insertion, so we need to undo whatever has been done
           document.DocUndoManager.RemoveOneEntry();
-          document.Remove(wall, Document.UndoMode.CONTINUE_UNDO);
+          document.Remove(wall, Document.UndoMode.CreateItem);
           if (theCursorType == CursorType.TwoPointsSequenced)
           {
             // reset the last point
@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         }
       }
 
-      return Result.CONTINUE;
+      return Result.GoOn;
     }
 
     internal BStory Story

@@ -2,7 +2,6 @@ using Torvolio.CaltaRa.Elements.Foundation;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CyCore.BCore;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls;
@@ -90,7 +89,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtThickness.MaxValue = 10.0;
       this.edtThickness.MinValue = 0.001;
       this.edtThickness.Name = "edtThickness";
-      this.edtThickness.ValueType = NumericValueType.PositiveValue;
+      this.edtThickness.ValueType = NumericValueType.Common;
       resourceManager.ApplyResources((object) this.lblThickness, "lblThichness");
       this.lblThickness.Name = "lblThichness";
       resourceManager.ApplyResources((object) this.edtHeight, "edtHeight");
@@ -98,13 +97,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtHeight.MaxValue = 10.0;
       this.edtHeight.MinValue = 0.001;
       this.edtHeight.Name = "edtHeight";
-      this.edtHeight.ValueType = NumericValueType.PositiveValue;
+      this.edtHeight.ValueType = NumericValueType.Common;
       resourceManager.ApplyResources((object) this.edtLevel, "edtLevel");
       this.edtLevel.BackColor = Color.Transparent;
       this.edtLevel.MaxValue = 1000.0;
       this.edtLevel.MinValue = -1000.0;
       this.edtLevel.Name = "edtLevel";
-      this.edtLevel.ValueType = NumericValueType.PositiveValue;
+      this.edtLevel.ValueType = NumericValueType.Common;
       resourceManager.ApplyResources((object) this.lblHeight, "lblHeight");
       this.lblHeight.Name = "lblHeight";
       resourceManager.ApplyResources((object) this.lblLevel, "lblLevel");
@@ -123,7 +122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       resourceManager.ApplyResources((object) this.lblLineProperties, "lblLineProperties");
       this.lblLineProperties.Name = "lblLineProperties";
       resourceManager.ApplyResources((object) this.prvLineProperties, "prvLineProperties");
-      this.prvLineProperties.Cursor = Cursors.Hand;
+      this.prvLineProperties.Cursor = System.Windows.Forms.Cursors.Hand;
       this.prvLineProperties.Name = "prvLineProperties";
       this.prvLineProperties.PropertiesChanged += new PropertiesChangedEventHandler(this.OnLinePropertiesChanged);
       resourceManager.ApplyResources((object) this.textureTransformSelector, "textureTransformSelector");
@@ -184,10 +183,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     {
       // Reentry guard: editor changes made below can call this method again.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.None;
+        return UpdateDialogDataResult.NoOperation;
       BaseStripFoundationProperties data = this.Data as BaseStripFoundationProperties;
       if (data == null)
-        return UpdateDialogDataResult.Failed;
+        return UpdateDialogDataResult.DataInvalid;
       this.updatingDialogData = true;
       UpdateDialogDataResult updateDialogDataResult;
       if (updateDialogData)
@@ -201,7 +200,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         // differed all end up the same.
         foreach (LineProperties wallFaceLineProp in data.WallFaceLineProps)
           wallFaceLineProp.CopyValuesFrom((CyDialogData) this.prvLineProperties.LineProperties);
-        updateDialogDataResult = UpdateDialogDataResult.DataChanged;
+        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
       }
       else
       {
@@ -218,7 +217,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         // stay apart from the data until they are applied.
         this.prvLineProperties.LineProperties.CopyValuesFrom((CyDialogData) data.WallFaceLineProps[0]);
         this.edtHeight.Value = data.Height;
-        updateDialogDataResult = UpdateDialogDataResult.Updated;
+        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
       }
       this.updatingDialogData = false;
       return updateDialogDataResult;

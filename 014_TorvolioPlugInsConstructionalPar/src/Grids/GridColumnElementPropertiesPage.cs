@@ -9,10 +9,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
 	using Torvolio.CaltaRa;
 	using Torvolio.CaltaRa.Elements.Grids;
 	using Torvolio.CaltaRa.Elements;
-	using Torvolio.CaltaRa.Catalog;
 	using Torvolio.CaltaRa.Materials;
 	using Torvolio.CyGUI.Base;
-	using Torvolio.CyGUI.Layout;
 	using Torvolio.CyGUI.Controls;
 
 	using Strings = Torvolio.PlugIns.ConstructionalParts.Resources.Strings;
@@ -83,12 +81,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.Undefined;
+                return UpdateDialogDataResult.NoOperation;
             BaseGridColumnElementProperties props = this.Data as BaseGridColumnElementProperties;
             if (props == null)
-                return UpdateDialogDataResult.NoDataSet;
+                return UpdateDialogDataResult.DataInvalid;
             // Stays Failed if an exception is thrown. The exception is logged, not rethrown.
-            UpdateDialogDataResult returnCode = UpdateDialogDataResult.Failed;
+            UpdateDialogDataResult returnCode = UpdateDialogDataResult.DataInvalid;
             updatingDialogData = true;
             try
             {
@@ -100,19 +98,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     props.Height = nHeight.Value;
                     // Continuous allows resizing in all directions; otherwise only the width is
                     // resized.
-                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.All : GridResizeOptions.Width;
+                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.FitAll;
                     props.BorderRight = nBorder.Value;
                     props.IgnoreOpenings = chkIgnoreOpenings.Checked;
-                    returnCode = UpdateDialogDataResult.Success;
+                    returnCode = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
                     nBorder.Value = props.BorderRight;
                     nWidth.Value = props.Width - props.BorderRight;
                     nHeight.Value = props.Height;
-                    chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.All;
+                    chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.ResizeAll;
                     chkIgnoreOpenings.Checked = props.IgnoreOpenings;
-                    returnCode = UpdateDialogDataResult.User;
+                    returnCode = UpdateDialogDataResult.DataValidated;
                 }
             }
             catch (Exception ex)

@@ -9,14 +9,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 	using Infragistics.Win.UltraWinEditors;
 
 	using Torvolio.CaltaRa;
-	using Torvolio.CaltaRa.Loading;
 	using Torvolio.CaltaRa.Elements;
 	using Torvolio.CaltaRa.Elements.Layer;
 	using Torvolio.CaltaRa.Materials;
 	using Torvolio.CaltaRa.Controls;
 	using Torvolio.CaltaRa.Controls.Layer;
 	using Torvolio.CyCore.V2D;
-	using Torvolio.CaltaRa.Controls.Library;
 	using Torvolio.PrilaZo.IO;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyGUI.Drawing;
@@ -118,7 +116,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 			cboLayer.LostFocus += new EventHandler(cboLayer_LostFocus);
 			// Restricts the catalog selector to wall layout files.
 			catalogLayoutSelector.FileTypeCategory = 
-				IOManager.IOCategories[AECCategoryType.WallLayout];
+				IOManager.IOCategories[AECCategoryType.Layouts];
 			// Update the layout list
 			UpdateDialogData(false);
 			layoutPreview.LayoutProperties = layoutProperties;
@@ -132,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 		{
 			// Setting the combo items or the editor values raises events that call back into this
 			// method. The flag turns those nested calls into no-ops that return Undefined.
-			if (updatingDialogData) return UpdateDialogDataResult.Undefined;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 
 			updatingDialogData = true;
 			UpdateDialogDataResult returnCode;
@@ -159,7 +157,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 						// LayoutChanged take effect here.
 						updateAll();
 					}
-					returnCode = UpdateDialogDataResult.Success;
+					returnCode = UpdateDialogDataResult.DataValidated;
 				}
 				else
 				{
@@ -178,7 +176,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 					// Setting the index raises SelectedIndexChanged, which loads the chosen layer
 					// into the editors.
 					cboLayer.SelectedIndex = lastLayoutIndex;
-					returnCode = UpdateDialogDataResult.User;
+					returnCode = UpdateDialogDataResult.DataValidated;
 				}
 				layoutProperties.UpdateLayoutChanges();
 				updateLayoutPreview();

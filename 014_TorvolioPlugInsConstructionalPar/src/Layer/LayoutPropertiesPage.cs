@@ -66,10 +66,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData) 
-                return UpdateDialogDataResult.NoAction;
+                return UpdateDialogDataResult.NoOperation;
             layoutPropertiesObject = Data as BaseLayoutProperties;
             if (layoutPropertiesObject == null) 
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
             updatingDialogData = true;
             UpdateDialogDataResult updateDialogDataResult;
             try
@@ -78,10 +78,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
                 // direction reports Updated with nothing to do.
                 if (updateDialogData)
                 {
-                    updateDialogDataResult = UpdateDialogDataResult.Updated;
+                    updateDialogDataResult = UpdateDialogDataResult.DataValidated;
                     return updateDialogDataResult;
                 }
-                updateDialogDataResult = UpdateDialogDataResult.Changed;
+                updateDialogDataResult = UpdateDialogDataResult.DataValidated;
                 // Control values are written with FillData(false); on finishing the page,
                 // FillData(true) is used instead.
                 layoutControl.FillData(false);

@@ -49,10 +49,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Measurement
         {
             // Guards against re-entry, because setting control values below raises change events
             // that lead back here.
-            if (updatingDialogData) return UpdateDialogDataResult.NoAction;
+            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
             MeasureMultiProperties multiMeasureProps = Data as MeasureMultiProperties;
             if (multiMeasureProps == null)
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
             updatingDialogData = true;
             try
             {
@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Measurement
                     chkMeasureOverall.Checked =
                         multiMeasureProps.DisplayOptions.HasFlag(MultiMeasureDisplayOptions.Sum);
 
-                    return UpdateDialogDataResult.Changed;
+                    return UpdateDialogDataResult.DataValidated;
                 }
                 // Cleared first, so unchecked boxes remove their flags rather than keeping old
                 // ones.
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Measurement
 
                 multiMeasureProps.DistanceBetween = numDistBetween.Value;
                 multiMeasureProps.InnerDistance = numInnerDistance.Value;
-                return UpdateDialogDataResult.Updated;
+                return UpdateDialogDataResult.DataValidated;
             }
             finally
             {

@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 			// 
 			// catalogFileSelector
 			// 
-			this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.CassettePartConstruction;
+			this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.AECElements;
 			resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
 			this.catalogFileSelector.Name = "catalogFileSelector";
 			this.catalogFileSelector.SplitButton = false;

@@ -109,13 +109,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 			// otherwise bring the code back here.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.Cancelled;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			WindowConstructionProperties props = Data as WindowConstructionProperties;
 			if (props == null)
 			{
-				return UpdateDialogDataResult.Failed;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			// The flag is cleared at the end only on the normal path; an exception in between
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				props.ParapetHeight = this.edtParapetHeight.Value;
 				props.ConstructionFile = this.catalogFileSelector.File;
 				this.constructionControl.UpdateSketch(true);
-				result = UpdateDialogDataResult.ControlsToDialogValues;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				// Update the rest
 				this.catalogFileSelector.File = props.ConstructionFile;
 				this.constructionControl.InitializeContent(props);
-				result = UpdateDialogDataResult.DialogValuesToControls;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			updatingDialogData = false;
 
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 		private double GetAdditionalHeightForRight(bool right)
 		{
 			AdditionalElementsProperties additionalProps = GetAdditionalProperties();
-			if (additionalProps != null && additionalProps.ShutterType == ShutterType.RollingShutter)
+			if (additionalProps != null && additionalProps.ShutterType == ShutterType.Support)
 			{
 				if (right && !additionalProps.LeaveHeight)
 				{
@@ -259,18 +259,18 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				}
 				else if (sender == this.numElementHeight)
 				{
-					InitializeElementHeight(props, (e as PropertyChangedArgs));
+					InitializeElementHeight(props, (e as BaseOpeningPropertyChangedEventArgs));
 				}
-				else if (e is PropertyChangedArgs)
+				else if (e is BaseOpeningPropertyChangedEventArgs)
 				{
-					PropertyChangedArgs args = (PropertyChangedArgs)e;
+					BaseOpeningPropertyChangedEventArgs args = (BaseOpeningPropertyChangedEventArgs)e;
 					this.edtHeight.Value = this.edtHeight.Value + args.HeightDifference;
 					this.numElementHeight.Value = this.numElementHeight.Value + args.ElementHeightDifference;
 				}
 				else
 				{
 					InitializeElementWidth(props);
-					InitializeElementHeight(props, (e as PropertyChangedArgs));
+					InitializeElementHeight(props, (e as BaseOpeningPropertyChangedEventArgs));
 				}
 			}
 
@@ -289,7 +289,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				return;
 			}
 
-			IFileTypeCategory category = IOManager.IOCategories[AECCategoryType.CassettePartConstruction];
+			IFileTypeCategory category = IOManager.IOCategories[AECCategoryType.Custom];
 			if (category != null)
 			{
 				IConstructionLoader loader = category.IORegister.FindLoaderByExtension(f.FileName) as IConstructionLoader;
@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 								construction.Width = props.Width;
 								construction.Height = props.Height;
 							}
-							props.InvokeEvent(DialogDataEventType.DataChanged);
+							props.InvokeEvent(DialogDataEventType.UpdateDialog);
 						}
 					}
 				}
@@ -370,7 +370,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
 			initiallyFocusedControl = edtWidth;
 
-			this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.CassettePartConstruction];
+			this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Custom];
 
 			// Register events
 			edtWidth.ValueChanged += new EventHandler(OnWidthHeightChanged);
@@ -465,7 +465,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 		/// </summary>
 		/// <param name="props">Opening properties</param>
 		/// <param name="e">Property changed arguments</param>
-		private void InitializeElementHeight(BaseOpeningProperties props, PropertyChangedArgs e)
+		private void InitializeElementHeight(BaseOpeningProperties props, BaseOpeningPropertyChangedEventArgs e)
 		{
 			// Passing false means the rolling shutter box height is added only when LeaveHeight is
 			// set; with LeaveHeight off the opening height equals the element height plus rabbets.

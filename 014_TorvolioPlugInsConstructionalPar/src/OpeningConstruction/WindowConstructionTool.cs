@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
         #region Constructors
 
         public WindowConstructionTool(Document doc, BFoil foil)
-            : this(doc, foil, InsertionDirection.Outside)
+            : this(doc, foil, InsertionDirection.OutSide)
         {
         }
 
@@ -100,10 +100,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
         public WindowConstructionTool(Document doc, BFoil foil, InsertionDirection insertionDir)
             : base(doc, foil, ResourceHelper.GetString("strWindowConstruction"), 
-            null, ExclusiveMode.Active,
+            null, ExclusiveMode.Exclusive,
                 1, insertionDir)
         {
-            adjustAtObjectFlags = SnapOnObjectFlags.RepresentantPoint;
+            adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
         }
 
         #endregion
@@ -188,14 +188,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             if (this.InsertionWall == null || !ValidPosition)
             {
                 windowCursor.Lines3DClear();
-                windowCursor.TypeOfCursor = CursorStandard.CursorType.Wire;
+                windowCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
                 if (this.InsertionWall != null)
                 {
-                    FormCursor = Cursors.No;    
+                    FormCursor = System.Windows.Forms.Cursors.No;    
                 }
                 else
                 {
-                    FormCursor = Cursors.Default;
+                    FormCursor = System.Windows.Forms.Cursors.Default;
                 }
                 return;
             }
@@ -205,7 +205,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                 return;
 
 
-            FormCursor = Cursors.Default;
+            FormCursor = System.Windows.Forms.Cursors.Default;
             Poly3ExList windowPolys = wc.GetOpeningPolys();
 
             if (arrowEdges != null)
@@ -223,7 +223,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                 windowPolys.Rotate(Vector3.zeroVector, Vector3.unitZ, wc.RefNormalRotationZ);
             }
 
-            windowCursor.TypeOfCursor = CursorStandard.CursorType.Standard;
+            windowCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
             windowCursor.Lines3DClear();
             if (windowPolys != null)
             {
@@ -247,20 +247,20 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             // instead of aborting.
             if (InsertionWall == null || !ValidPosition)
             {
-                return Result.Successful;
+                return Result.Done;
             }
             BaseWindowConstruction window = cursoringObject.Clone() as BaseWindowConstruction;
             if (window == null)
             {
-                return Result.Fail;
+                return Result.GoOn;
             }
 
             // View updates are suspended while the wall and its children change, and are
             // re-enabled in finally only if this call actually disabled them.
-            bool changed = document.DisableAllViewMans(ViewManEnableToggleFlags.SkipWriteLocked);
+            bool changed = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
             try
             {
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Undo, undoText);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
                 // The wall and the window are taken out of view management while they change and
                 // put back afterwards, so their display is rebuilt from the final state.
                 window.SetInsertionParent(null);
@@ -303,7 +303,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
                 // The whole placement is recorded as one undo entry, so the insert itself uses
                 // NoUndo to avoid a second, nested entry.
-                document.Insert(window, foil, Document.UndoMode.NoUndo);
+                document.Insert(window, foil, Document.UndoMode.None);
                 InsertionWall.AddChildElement(window, false);
                 if (sillText != null)
                 {
@@ -334,7 +334,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                 if (changed)
                     document.EnableAllViewMans(true);
             }
-            return Result.Successful;
+            return Result.Done;
         }
 
         #endregion

@@ -5,38 +5,24 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
     using System.ComponentModel;
     using System.Drawing;
     using System.Windows.Forms;
-    using Torvolio.Compatibility;
     using Torvolio.CyGUI.Base;
-    using Torvolio.CyGUI.Misc;
     using Torvolio.CyGUI.Controls;
     using Torvolio.CyGUI.Sketches;
     using Torvolio.CyGUI;
     using Torvolio.CyMath;
-    using Torvolio.CyMath.Design;
     using Torvolio.CyMath.Geo2D;
     using Torvolio.CyMath.Geo3D;
-    using Torvolio.CyMath.Hilbert;
-    using Torvolio.CyMath.Tessellator;
     using Torvolio.PrilaZo;
     using Torvolio.PrilaZo.IO;
-    using Torvolio.PrilaZo.Types;
     using Torvolio.CaltaRa;
-    using Torvolio.CaltaRa.Connectors;
     using Torvolio.CaltaRa.Elements;
     using Torvolio.CaltaRa.Elements.Openings;
     using Torvolio.CaltaRa.Elements.OpeningConstruction;
     using Torvolio.CaltaRa.Elements.Profile;
     using Torvolio.CaltaRa.Materials;
-    using Torvolio.CaltaRa.Objects;
-    using Torvolio.CaltaRa.Painting;
-    using Torvolio.CaltaRa.Tools;
-    using Torvolio.CaltaRa.Wrapper;
     using Torvolio.CyCore;
     using Torvolio.CyCore.Graphics3D;
-    using Torvolio.CyCore.Grip;
     using Torvolio.CyVisu.Public;
-    using Torvolio.CyVisu.Base;
-    using Torvolio.CyVisu.Silhouette;
     using Torvolio.CyVisu.Collections;
     using Torvolio.CySolid.Collections;
     using Torvolio.CySolid;
@@ -77,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.aecMaterialSelector = new Torvolio.CaltaRa.Materials.AECMaterialSelector();
             this.textureTransformSelector = new Torvolio.CyCore.Graphics3D.TextureTransformSelector();
             this.lbl3DObject = new System.Windows.Forms.Label();
-            this.pick3DObject = new Torvolio.CyGUI.Controls.FilePicker();
+            this.pick3DObject = new Torvolio.WelneRel.Controls.FilePicker();
             this.grpDimensions = new System.Windows.Forms.GroupBox();
             this.numOffsetDepth = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblOffsetDepth = new System.Windows.Forms.Label();
@@ -715,12 +701,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.previewFittings.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.previewFittings.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.previewFittings.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.previewFittings.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
+            this.previewFittings.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.SingleColor;
             this.previewFittings.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.previewFittings.BackpicURL = "";
             this.previewFittings.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
             this.previewFittings.CurrentObject = null;
-            this.previewFittings.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Smooth;
+            this.previewFittings.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
             this.previewFittings.DrawSnapGhost = true;
             this.previewFittings.FixedLineColor = System.Drawing.Color.Black;
             this.previewFittings.FixedLines = false;
@@ -749,8 +735,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.previewFittings.SnapPointsVisible = false;
             this.previewFittings.SnapPointTransparency = 0.25D;
             this.previewFittings.SnapRadius = 0.3D;
-            this.previewFittings.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapToPoint | Torvolio.CyVisu.Public.SnapFlags.SnapToLine) 
-            | Torvolio.CyVisu.Public.SnapFlags.SnapToFace)));
+            this.previewFittings.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnLines) 
+            | Torvolio.CyVisu.Public.SnapFlags.SnapOnFaces)));
             this.previewFittings.TextureBasePath = "";
             this.previewFittings.UIEnabled = true;
             this.previewFittings.ViewLocked = false;
@@ -865,12 +851,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.TorvolioPreview2.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.TorvolioPreview2.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.TorvolioPreview2.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.TorvolioPreview2.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
+            this.TorvolioPreview2.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.SingleColor;
             this.TorvolioPreview2.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.TorvolioPreview2.BackpicURL = "";
             this.TorvolioPreview2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
             this.TorvolioPreview2.CurrentObject = null;
-            this.TorvolioPreview2.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Smooth;
+            this.TorvolioPreview2.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
             this.TorvolioPreview2.DrawSnapGhost = true;
             this.TorvolioPreview2.FixedLineColor = System.Drawing.Color.Black;
             this.TorvolioPreview2.FixedLines = false;
@@ -899,8 +885,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.TorvolioPreview2.SnapPointsVisible = false;
             this.TorvolioPreview2.SnapPointTransparency = 0.25D;
             this.TorvolioPreview2.SnapRadius = 0.3D;
-            this.TorvolioPreview2.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapToPoint | Torvolio.CyVisu.Public.SnapFlags.SnapToLine) 
-            | Torvolio.CyVisu.Public.SnapFlags.SnapToFace)));
+            this.TorvolioPreview2.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnLines) 
+            | Torvolio.CyVisu.Public.SnapFlags.SnapOnFaces)));
             this.TorvolioPreview2.TextureBasePath = "";
             this.TorvolioPreview2.UIEnabled = true;
             this.TorvolioPreview2.ViewLocked = false;
@@ -948,12 +934,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.preview.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.preview.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.preview.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
+            this.preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.SingleColor;
             this.preview.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.preview.BackpicURL = "";
             this.preview.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
             this.preview.CurrentObject = null;
-            this.preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Smooth;
+            this.preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
             this.preview.DrawSnapGhost = true;
             this.preview.FixedLineColor = System.Drawing.Color.Black;
             this.preview.FixedLines = false;
@@ -982,8 +968,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.preview.SnapPointsVisible = false;
             this.preview.SnapPointTransparency = 0.25D;
             this.preview.SnapRadius = 0.3D;
-            this.preview.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapToPoint | Torvolio.CyVisu.Public.SnapFlags.SnapToLine) 
-            | Torvolio.CyVisu.Public.SnapFlags.SnapToFace)));
+            this.preview.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnLines) 
+            | Torvolio.CyVisu.Public.SnapFlags.SnapOnFaces)));
             this.preview.TextureBasePath = "";
             this.preview.UIEnabled = true;
             this.preview.ViewLocked = false;
@@ -1056,7 +1042,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         private Torvolio.CyGUI.Controls.NumericEditor numHeight;
         private System.Windows.Forms.Label lblOverlapLeft;
         private System.Windows.Forms.Label lbl3DObject;
-        private Torvolio.CyGUI.Controls.FilePicker pick3DObject;
+        private Torvolio.WelneRel.Controls.FilePicker pick3DObject;
         private Torvolio.CyGUI.Controls.NumericEditor numOverlapRight;
         private System.Windows.Forms.Label lblOverlapRight;
         private System.Windows.Forms.GroupBox grpDimensions;

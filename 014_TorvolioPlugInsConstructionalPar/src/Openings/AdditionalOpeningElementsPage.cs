@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     previewOpening = new BaseWindowConstruction(null, null, opening?.Transformation, Vector3.unitY, Data.DialogDataObjects, true);
                 }
             } else {
-                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.Refresh, new EventArgs());
+                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, new EventArgs());
                 previewOpening.ApplyDataToObject(Data.DialogDataObjects, changeArgs);
             }
             previewInitialized = true;
@@ -241,10 +241,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData) {
             if (updatingDialogData) {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
             if (elementsProps == null) {
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
             }
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -262,19 +262,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // branch.
                 switch (optShutterType.CheckedIndex) {
                 case 0:
-                    elementsProps.ShutterType = ShutterType.RollerShutter;
+                    elementsProps.ShutterType = ShutterType.Support;
                     break;
                 case 1:
                     elementsProps.ShutterType = ShutterType.Porch;
                     break;
                 case 2:
-                    elementsProps.ShutterType = ShutterType.Simple;
+                    elementsProps.ShutterType = ShutterType.None;
                     break;
                 case 3:
                     elementsProps.ShutterType = ShutterType.None;
                     break;
                 }
-                if (elementsProps.ShutterType == ShutterType.RollerShutter) {
+                if (elementsProps.ShutterType == ShutterType.Support) {
                     // A roller shutter with zero depth offset is shown as 0.001 in the editor (see
                     // the read-back branch), so a value within 1e-05 of 0.001 is stored back as
                     // exactly zero. Other shutter types store the editor value unchanged.
@@ -287,7 +287,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 if (oldShutterType == elementsProps.ShutterType) {
                     if (elementsProps.ShutterType == ShutterType.Porch) {
                         elementsProps.ShutterFilePorch = fileSelShutters.File;
-                    } else if (elementsProps.ShutterType == ShutterType.RollerShutter) {
+                    } else if (elementsProps.ShutterType == ShutterType.Support) {
                         elementsProps.ShutterFile = fileSelShutters.File;
                     }
                 }
@@ -316,10 +316,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 UpdateControlStates();
                 NotifyShutterSupportChanges(oldHeight, oldLeaveHeight, oldShutterType);
                 UpdatePreview();
-                result = UpdateDialogDataResult.DataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             } else {
                 pick3DObject.Path = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
-                optShutterType.CheckedIndex = elementsProps.ShutterType == ShutterType.None ? 3 : elementsProps.ShutterType == ShutterType.Simple ? 2 : elementsProps.ShutterType == ShutterType.Porch ? 1 : 0;
+                optShutterType.CheckedIndex = elementsProps.ShutterType == ShutterType.None ? 3 : elementsProps.ShutterType == ShutterType.None ? 2 : elementsProps.ShutterType == ShutterType.Porch ? 1 : 0;
                 if (constructionProps != null && casement != null) {
                     optFittingPos.CheckedIndex = casement.Hinge == HingePlacement.Right ? 0 : 1;
                 }
@@ -331,7 +331,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // A zero offset on a roller shutter is shown as 0.001 rather than 0. The write
                 // branch maps it back to zero, so the two branches must keep the same sentinel and
                 // tolerance.
-                if (elementsProps.ShutterType == ShutterType.RollerShutter && Math.Abs(elementsProps.OffsetDepth) < 1e-05) {
+                if (elementsProps.ShutterType == ShutterType.Support && Math.Abs(elementsProps.OffsetDepth) < 1e-05) {
                     numOffsetDepth.Value = 0.001;
                 } else {
                     numOffsetDepth.Value = elementsProps.OffsetDepth;
@@ -347,7 +347,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 }
                 chkScaleObject.Checked = !elementsProps.ScaleShutterObject;
                 fileSelShutters.File = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
-                result = UpdateDialogDataResult.ControlsUpdated;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             updatingDialogData = false;
             return result;
@@ -360,12 +360,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// both deltas are within 1e-05.
         /// </summary>
         private void NotifyShutterSupportChanges(double oldHeight, bool oldLeaveHeight, ShutterType oldShutterType) {
-            if (oldShutterType != ShutterType.RollerShutter && elementsProps.ShutterType != ShutterType.RollerShutter) {
+            if (oldShutterType != ShutterType.Support && elementsProps.ShutterType != ShutterType.Support) {
                 return;
             }
             supportOffset = 0d;
             double heightOffset = 0d;
-            if (oldShutterType == ShutterType.RollerShutter || elementsProps.ShutterType == ShutterType.RollerShutter) {
+            if (oldShutterType == ShutterType.Support || elementsProps.ShutterType == ShutterType.Support) {
                 if (Math.Abs(oldHeight - elementsProps.Height) > 1e-05) {
                     // With LeaveHeight set, a height change moves the support. Otherwise it
                     // changes the opening height. Example: 0.25 to 0.30 gives an offset of 0.05.
@@ -385,7 +385,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 } else if (elementsProps.ShutterType != oldShutterType) {
                     // Leaving roller-shutter type gives back the box height to whichever side took
                     // it; entering it takes the new height from that side.
-                    if (oldShutterType == ShutterType.RollerShutter) {
+                    if (oldShutterType == ShutterType.Support) {
                         if (!oldLeaveHeight) {
                             heightOffset = oldHeight;
                         }
@@ -409,23 +409,23 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // also called from within UpdateDialogData.
             bool wasUpdating = updatingDialogData;
             updatingDialogData = true;
-            numOverlap.Enabled = !(elementsProps.ShutterType == ShutterType.RollerShutter);
-            numOverlapRight.Enabled = !(elementsProps.ShutterType == ShutterType.RollerShutter);
-            chkLeaveHeight.Enabled = elementsProps.ShutterType == ShutterType.RollerShutter;
-            lblMaterial.Enabled = elementsProps.ShutterType == ShutterType.Simple;
-            aecMaterialSelector.Enabled = elementsProps.ShutterType == ShutterType.Simple;
-            textureTransformSelector.Enabled = elementsProps.ShutterType == ShutterType.Simple;
-            lbl3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.RollerShutter;
-            pick3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.RollerShutter;
+            numOverlap.Enabled = !(elementsProps.ShutterType == ShutterType.Support);
+            numOverlapRight.Enabled = !(elementsProps.ShutterType == ShutterType.Support);
+            chkLeaveHeight.Enabled = elementsProps.ShutterType == ShutterType.Support;
+            lblMaterial.Enabled = elementsProps.ShutterType == ShutterType.None;
+            aecMaterialSelector.Enabled = elementsProps.ShutterType == ShutterType.None;
+            textureTransformSelector.Enabled = elementsProps.ShutterType == ShutterType.None;
+            lbl3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.Support;
+            pick3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.Support;
             fileSelShutters.File = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
             if (elementsProps.ShutterType == ShutterType.Porch) {
                 fileSelShutters.File = elementsProps.ShutterFilePorch;
-            } else if (elementsProps.ShutterType == ShutterType.RollerShutter) {
+            } else if (elementsProps.ShutterType == ShutterType.Support) {
                 fileSelShutters.File = elementsProps.ShutterFile;
             }
             if (elementsProps.ShutterType == ShutterType.Porch) {
                 pick3DObject.Path = elementsProps.ShutterFilePorch;
-            } else if (elementsProps.ShutterType != ShutterType.Simple) {
+            } else if (elementsProps.ShutterType != ShutterType.None) {
                 pick3DObject.Path = elementsProps.ShutterFile;
             }
             sketchProfile.Profile = elementsProps.FoldProps?.Profile;
@@ -456,7 +456,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 transform.Matrix.CopyValuesFrom(wallInverseMatrix);
                 previewOpening = new BaseWindowConstruction(null, null, new Transform3D(transform), Vector3.negativeUnitY, Data.DialogDataObjects, true);
             } else {
-                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.Refresh, new EventArgs());
+                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, new EventArgs());
                 previewOpening.ApplyDataToObject(Data.DialogDataObjects, changeArgs);
             }
             openingVisual = previewOpening.CreateVisualizationObject();
@@ -480,7 +480,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             preview.Scene.AddObject(openingVisual);
             if (previewOpening != null) {
                 SolidCollList solids = new SolidCollList();
-                double height = elementsProps.ShutterType == ShutterType.RollerShutter && chkLeaveHeight.Checked ? previewOpening.Height : previewOpening.Height;
+                double height = elementsProps.ShutterType == ShutterType.Support && chkLeaveHeight.Checked ? previewOpening.Height : previewOpening.Height;
                 if (wallSolid != null) {
                     Solid openingSolid = previewOpening.CreatePreviewSolid(previewOpening, false, height, wallThickness, elementsProps);
                     openingSolid.Transform(wallInverseMatrix);
@@ -671,7 +671,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         private void OnShutterFileChanged(object sender, FileChangedEventArgs e) {
             if (elementsProps.ShutterType == ShutterType.Porch) {
                 elementsProps.ShutterFilePorch = fileSelShutters.File;
-            } else if (elementsProps.ShutterType == ShutterType.RollerShutter) {
+            } else if (elementsProps.ShutterType == ShutterType.Support) {
                 elementsProps.ShutterFile = fileSelShutters.File;
             }
             OnDialogPageChanged(this, null);

@@ -12,7 +12,6 @@ using Torvolio.CaltaRa.Elements;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyGUI.Tools;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Wall;
 
@@ -108,7 +107,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			if ( props == null )
 			{
 				// Data of the wrong type reports Initial, not NoChange.
-				return UpdateDialogDataResult.Initial;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			// The flag is set before the result is built, so nested calls return early. It must be
@@ -116,14 +115,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			updatingDialogData = true;
 
 			// Initialisieren des Ergebnisses.
-			UpdateDialogDataResult res = UpdateDialogDataResult.NoChange;
+			UpdateDialogDataResult res = UpdateDialogDataResult.NoOperation;
 
 			// Wenn neue Daten übertragen werden sollen.
 			if ( updateDialogData )
 			{
 				// Update is reported only when the caller asks for the dialog to be refreshed.
 				// Otherwise the result stays NoChange.
-				res = UpdateDialogDataResult.Update;
+				res = UpdateDialogDataResult.DataValidated;
 			}
 
 			updatingDialogData = false;

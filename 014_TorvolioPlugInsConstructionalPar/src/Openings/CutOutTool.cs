@@ -1,12 +1,10 @@
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Elements.Windows;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Graphics2D;
-using Torvolio.CyCore.Materials;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
@@ -131,7 +129,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                             // so the outline follows the wall direction.
                             polys.Rotate(Vector3.zeroVector, Vector3.unitZ, baseCutOut.RefNormalRotationZ);
                         }
-                        cutOutCursor.TypeOfCursor = CursorStandard.CursorType.Standard;
+                        cutOutCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
                         cutOutCursor.Lines3DClear();
                         if (polys != null)
                         {
@@ -168,11 +166,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             base.TransferPoint(point);
             if (this.InsertionWall == null || !base.ValidPosition)
             {
-                return Tool.Result.Continue;
+                return Tool.Result.GoOn;
             }
             // View managers are disabled during insertion. They are re-enabled only if this call
             // disabled them.
-            bool scriptMode = this.document.DisableAllViewMans(ViewManEnableToggleFlags.Options);
+            bool scriptMode = this.document.DisableAllViewMans(ViewManEnableToggleFlags.None);
             try
             {
                 // A clone is inserted so the template stays in use as the cursor for further
@@ -180,7 +178,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 BaseCutOut baseCutOut = this.CursoringObject.Clone() as BaseCutOut;
                 if (baseCutOut == null)
                 {
-                    return Tool.Result.Error;
+                    return Tool.Result.GoOn;
                 }
                 baseCutOut.SetInsertionParent(null);
                 // The wall is taken out of the view and put back after the child is added, so its
@@ -207,7 +205,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     this.document.EnableAllViewMans(true);
                 }
             }
-            return Tool.Result.Continue;
+            return Tool.Result.GoOn;
         }
     }
 }

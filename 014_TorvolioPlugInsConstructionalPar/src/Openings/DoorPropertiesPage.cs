@@ -18,7 +18,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             InitializeComponent();
             initiallyFocusedControl = edtWidth;
-            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.ParametricElementImportExport];
+            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Custom];
             edtHeight.ValueChanged += OnWidthHeightChanged;
             edtWidth.ValueChanged += OnWidthHeightChanged;
             // Sill height changes do not alter the displayed geometry, so they go to the
@@ -91,12 +91,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoChange;
+                return UpdateDialogDataResult.NoOperation;
             }
             BaseDoorProperties baseDoorProperties = Data as BaseDoorProperties;
             if (baseDoorProperties == null)
             {
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataInvalid;
             }
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 baseDoorProperties.FrameWidth = numFrameWidth.Value;
                 baseDoorProperties.FrameDepth = numFrameDepth.Value;
                 baseDoorProperties.RevealDepth = numRevealDepth.Value;
-                result = UpdateDialogDataResult.DataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     // inside UpdateDialogData leaves that call's guard in place.
                     bool flag = updatingDialogData;
                     updatingDialogData = true;
-                    if (openingProperties.RabbetType != RabbetType.NoRebate)
+                    if (openingProperties.RabbetType != RabbetType.None)
                     {
                         numElementWidth.Value = edtWidth.Value + openingProperties.RabbetLeft + openingProperties.RabbetRight;
                     }
@@ -198,7 +198,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     // is set. For example, an opening of 2.20 with rebates of 0.05 at top and
                     // bottom and a 0.30 shutter gives 2.20 + 0.10 - 0.30 = 2.00.
                     double shutterSupportOffset = this.GetShutterSupportOffset(true);
-                    if (openingProperties.RabbetType != RabbetType.NoRebate)
+                    if (openingProperties.RabbetType != RabbetType.None)
                     {
                         numElementHeight.Value = edtHeight.Value + openingProperties.RabbetTop + openingProperties.RabbetBottom - shutterSupportOffset;
                     }
@@ -325,7 +325,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             bool flag = updatingDialogData;
             updatingDialogData = true;
-            if (openingProperties.RabbetType != RabbetType.NoRebate)
+            if (openingProperties.RabbetType != RabbetType.None)
             {
                 edtWidth.Value = numElementWidth.Value - openingProperties.RabbetLeft - openingProperties.RabbetRight;
             }
@@ -347,7 +347,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             bool flag = updatingDialogData;
             double y = this.GetShutterSupportOffset(false);
             updatingDialogData = true;
-            if (openingProperties.RabbetType != RabbetType.NoRebate)
+            if (openingProperties.RabbetType != RabbetType.None)
             {
                 edtHeight.Value = numElementHeight.Value - openingProperties.RabbetTop - openingProperties.RabbetBottom + y;
             }
@@ -366,7 +366,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         private double GetShutterSupportOffset(bool fromOpeningHeight)
         {
             AdditionalElementsProperties additionalElementsProperties = this.GetOpeningAdditionalElementsProperties();
-            if (additionalElementsProperties.ShutterType == ShutterType.BlindShutter)
+            if (additionalElementsProperties.ShutterType == ShutterType.Support)
             {
                 if (fromOpeningHeight && !additionalElementsProperties.LeaveHeight)
                 {
@@ -473,28 +473,28 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             edtParapetHeight.LabelWidth = 24;
             resources.ApplyResources(edtParapetHeight, "edtParapetHeight");
             edtParapetHeight.Name = "edtParapetHeight";
-            edtParapetHeight.Value = new double?((double)1);
-            edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            edtParapetHeight.Value = (double)1;
+            edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtHeight
             // 
             edtHeight.BackColor = System.Drawing.Color.Transparent;
             edtHeight.LabelWidth = 24;
             resources.ApplyResources(edtHeight, "edtHeight");
-            edtHeight.MinValue = new double?((double)0.01);
+            edtHeight.MinValue = (double)0.01;
             edtHeight.Name = "edtHeight";
-            edtHeight.Value = new double?((double)1);
-            edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            edtHeight.Value = (double)1;
+            edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtWidth
             // 
             edtWidth.BackColor = System.Drawing.Color.Transparent;
             edtWidth.LabelWidth = 24;
             resources.ApplyResources(edtWidth, "edtWidth");
-            edtWidth.MinValue = new double?((double)0.01);
+            edtWidth.MinValue = (double)0.01;
             edtWidth.Name = "edtWidth";
-            edtWidth.Value = new double?((double)1);
-            edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            edtWidth.Value = (double)1;
+            edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             resources.ApplyResources(lblParapetHeight, "lblParapetHeight");
             lblParapetHeight.Name = "lblParapetHeight";
             resources.ApplyResources(lblHeight, "lblHeight");
@@ -525,20 +525,20 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numElementHeight.BackColor = System.Drawing.Color.Transparent;
             numElementHeight.LabelWidth = 24;
             resources.ApplyResources(numElementHeight, "numElementHeight");
-            numElementHeight.MinValue = new double?((double)0.01);
+            numElementHeight.MinValue = (double)0.01;
             numElementHeight.Name = "numElementHeight";
-            numElementHeight.Value = new double?((double)1);
-            numElementHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            numElementHeight.Value = (double)1;
+            numElementHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numElementWidth
             // 
             numElementWidth.BackColor = System.Drawing.Color.Transparent;
             numElementWidth.LabelWidth = 24;
             resources.ApplyResources(numElementWidth, "numElementWidth");
-            numElementWidth.MinValue = new double?((double)0.01);
+            numElementWidth.MinValue = (double)0.01;
             numElementWidth.Name = "numElementWidth";
-            numElementWidth.Value = new double?((double)1);
-            numElementWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            numElementWidth.Value = (double)1;
+            numElementWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblElementHeight
             // 
@@ -576,11 +576,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numDoorRebate.BackColor = System.Drawing.Color.Transparent;
             numDoorRebate.LabelWidth = 24;
             resources.ApplyResources(numDoorRebate, "numDoorRebate");
-            numDoorRebate.MaxValue = new double?(1.0);
-            numDoorRebate.MinValue = new double?(-1.0);
+            numDoorRebate.MaxValue = 1.0;
+            numDoorRebate.MinValue = -1.0;
             numDoorRebate.Name = "numDoorRebate";
-            numDoorRebate.Value = new double?(1.0);
-            numDoorRebate.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            numDoorRebate.Value = 1.0;
+            numDoorRebate.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblDoorOverlap
             // 
@@ -592,14 +592,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numDoorOverlap.BackColor = System.Drawing.Color.Transparent;
             numDoorOverlap.LabelWidth = 24;
             resources.ApplyResources(numDoorOverlap, "numDoorOverlap");
-            numDoorOverlap.MaxValue = new double?(1.0);
+            numDoorOverlap.MaxValue = 1.0;
             numDoorOverlap.Name = "numDoorOverlap";
-            numDoorOverlap.Value = new double?(1.0);
-            numDoorOverlap.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            numDoorOverlap.Value = 1.0;
+            numDoorOverlap.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // catalogFileSelector
             // 
-            catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Furniture;
+            catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
             resources.ApplyResources(catalogFileSelector, "catalogFileSelector");
             catalogFileSelector.Name = "catalogFileSelector";
             catalogFileSelector.SplitButton = false;
@@ -671,33 +671,33 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numRevealDepth.BackColor = System.Drawing.Color.Transparent;
             numRevealDepth.LabelWidth = 24;
             resources.ApplyResources(numRevealDepth, "numRevealDepth");
-            numRevealDepth.MaxValue = new double?(1.0);
-            numRevealDepth.MinValue = new double?(0.001);
+            numRevealDepth.MaxValue = 1.0;
+            numRevealDepth.MinValue = 0.001;
             numRevealDepth.Name = "numRevealDepth";
-            numRevealDepth.Value = new double?(1.0);
-            numRevealDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            numRevealDepth.Value = 1.0;
+            numRevealDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numFrameDepth
             // 
             numFrameDepth.BackColor = System.Drawing.Color.Transparent;
             numFrameDepth.LabelWidth = 24;
             resources.ApplyResources(numFrameDepth, "numFrameDepth");
-            numFrameDepth.MaxValue = new double?(1.0);
-            numFrameDepth.MinValue = new double?(0.001);
+            numFrameDepth.MaxValue = 1.0;
+            numFrameDepth.MinValue = 0.001;
             numFrameDepth.Name = "numFrameDepth";
-            numFrameDepth.Value = new double?(1.0);
-            numFrameDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            numFrameDepth.Value = 1.0;
+            numFrameDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // numFrameWidth
             // 
             numFrameWidth.BackColor = System.Drawing.Color.Transparent;
             numFrameWidth.LabelWidth = 24;
             resources.ApplyResources(numFrameWidth, "numFrameWidth");
-            numFrameWidth.MaxValue = new double?(1.0);
-            numFrameWidth.MinValue = new double?(0.001);
+            numFrameWidth.MaxValue = 1.0;
+            numFrameWidth.MinValue = 0.001;
             numFrameWidth.Name = "numFrameWidth";
-            numFrameWidth.Value = new double?(1.0);
-            numFrameWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
+            numFrameWidth.Value = 1.0;
+            numFrameWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblRevealDepth
             // 

@@ -57,12 +57,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings {
 			// The flag is set while this method writes to the controls; their change events would
 			// otherwise re-enter here and copy half-updated control values back into the data.
 			if (updatingDialogData) {
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			DoorRepresentationProperties repProps = Data as DoorRepresentationProperties;
 			if (repProps == null) {
-				return UpdateDialogDataResult.ErrorInvalidData;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			updatingDialogData = true;
@@ -71,11 +71,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings {
 			if (updateDialogData) {
 				repProps.Open3D = chkOpen3D.Checked;
 				repProps.OpeningAngle = numOpeningAngle.Value;
-				result = UpdateDialogDataResult.Success;
+				result = UpdateDialogDataResult.DataValidated;
 			} else {
 				chkOpen3D.Checked = repProps.Open3D;
 				numOpeningAngle.Value = repProps.OpeningAngle;
-				result = UpdateDialogDataResult.Update;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			updatingDialogData = false;
 			return result;
@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings {
 			((ISupportInitialize) this).BeginInit ();
 			SuspendLayout ();
 
-			prvSectionLineProps.Cursor = Cursors.Hand;
+			prvSectionLineProps.Cursor = System.Windows.Forms.Cursors.Hand;
 			resources.ApplyResources (prvSectionLineProps, "prvSectionLineProps");
 			prvSectionLineProps.Name = "prvSectionLineProps";
 			prvSectionLineProps.PropertiesChanged += new PropertiesChangedEventHandler (prvSectionLineProps_PropertiesChanged);

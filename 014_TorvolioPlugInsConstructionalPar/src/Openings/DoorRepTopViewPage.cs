@@ -237,11 +237,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             ((ISupportInitialize) this.numSidePartLineDistance).BeginInit();
             ((ISupportInitialize) this).BeginInit();
             base.SuspendLayout();
-            this.prvOuterEdgeLineProps.Cursor = Cursors.Hand;
+            this.prvOuterEdgeLineProps.Cursor = System.Windows.Forms.Cursors.Hand;
             resources.ApplyResources(this.prvOuterEdgeLineProps, "prvOuterEdgeLineProps");
             this.prvOuterEdgeLineProps.Name = "prvOuterEdgeLineProps";
             this.prvOuterEdgeLineProps.PropertiesChanged += new PropertiesChangedEventHandler(this.OnPreviewPropertiesChanged);
-            this.prvInnerEdgeLineProps.Cursor = Cursors.Hand;
+            this.prvInnerEdgeLineProps.Cursor = System.Windows.Forms.Cursors.Hand;
             resources.ApplyResources(this.prvInnerEdgeLineProps, "prvInnerEdgeLineProps");
             this.prvInnerEdgeLineProps.Name = "prvInnerEdgeLineProps";
             this.prvInnerEdgeLineProps.PropertiesChanged += new PropertiesChangedEventHandler(this.OnPreviewPropertiesChanged);
@@ -267,14 +267,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.optRepresentationType.TextIndentation = 2;
             resources.ApplyResources(this.lblOuterEdgeLineProps, "lblOuterEdgeLineProps");
             this.lblOuterEdgeLineProps.Name = "lblOuterEdgeLineProps";
-            this.prvTopViewFillProps.Cursor = Cursors.Hand;
+            this.prvTopViewFillProps.Cursor = System.Windows.Forms.Cursors.Hand;
             this.prvTopViewFillProps.FillProperties = null;
             resources.ApplyResources(this.prvTopViewFillProps, "prvTopViewFillProps");
             this.prvTopViewFillProps.Name = "prvTopViewFillProps";
             this.prvTopViewFillProps.PropertiesChanged += new PropertiesChangedEventHandler(this.OnPreviewPropertiesChanged);
             resources.ApplyResources(this.lblTopViewFillProps, "lblTopViewFillProps");
             this.lblTopViewFillProps.Name = "lblTopViewFillProps";
-            this.prvTopViewLineProps.Cursor = Cursors.Hand;
+            this.prvTopViewLineProps.Cursor = System.Windows.Forms.Cursors.Hand;
             resources.ApplyResources(this.prvTopViewLineProps, "prvTopViewLineProps");
             this.prvTopViewLineProps.Name = "prvTopViewLineProps";
             this.prvTopViewLineProps.PropertiesChanged += new PropertiesChangedEventHandler(this.OnPreviewPropertiesChanged);
@@ -330,7 +330,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             resources.ApplyResources(this.numLineDistance, "numLineDistance");
             this.numLineDistance.MaxValue = 1.0;
             this.numLineDistance.Name = "numLineDistance";
-            this.numLineDistance.ValueType = NumericValueType.PositiveRealNumber;
+            this.numLineDistance.ValueType = NumericValueType.Common;
             this.tabPageSymbol.BackColor = Color.Transparent;
             this.tabPageSymbol.Controls.Add(this.grpOffset);
             this.tabPageSymbol.Controls.Add(this.grpScaling);
@@ -354,14 +354,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.numOffsetY.MaxValue = 10.0;
             this.numOffsetY.MinValue = -10.0;
             this.numOffsetY.Name = "numOffsetY";
-            this.numOffsetY.ValueType = NumericValueType.RealNumber;
+            this.numOffsetY.ValueType = NumericValueType.Common;
             this.numOffsetX.BackColor = Color.Transparent;
             this.numOffsetX.LabelWidth = 0x18;
             resources.ApplyResources(this.numOffsetX, "numOffsetX");
             this.numOffsetX.MaxValue = 10.0;
             this.numOffsetX.MinValue = -10.0;
             this.numOffsetX.Name = "numOffsetX";
-            this.numOffsetX.ValueType = NumericValueType.RealNumber;
+            this.numOffsetX.ValueType = NumericValueType.Common;
             this.grpScaling.Controls.Add(this.lblScaleDepth);
             this.grpScaling.Controls.Add(this.optScaleDepth);
             this.grpScaling.Controls.Add(this.lblScaleWidth);
@@ -414,13 +414,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             resources.ApplyResources(this.numScaleDepth, "numScaleDepth");
             this.numScaleDepth.MaxValue = 1.0;
             this.numScaleDepth.Name = "numScaleDepth";
-            this.numScaleDepth.ValueType = NumericValueType.PositiveRealNumber;
+            this.numScaleDepth.ValueType = NumericValueType.Common;
             this.numScaleWidth.BackColor = Color.Transparent;
             this.numScaleWidth.LabelWidth = 0x18;
             resources.ApplyResources(this.numScaleWidth, "numScaleWidth");
             this.numScaleWidth.MaxValue = 1.0;
             this.numScaleWidth.Name = "numScaleWidth";
-            this.numScaleWidth.ValueType = NumericValueType.PositiveRealNumber;
+            this.numScaleWidth.ValueType = NumericValueType.Common;
             this.tabPageSideParts.BackColor = Color.Transparent;
             this.tabPageSideParts.Controls.Add(this.chkShowSideParts);
             this.tabPageSideParts.Controls.Add(this.chkSidePartUseRabbetDepth);
@@ -466,13 +466,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             resources.ApplyResources(this.numSidePartJambWidth, "numSidePartJambWidth");
             this.numSidePartJambWidth.MaxValue = 1.0;
             this.numSidePartJambWidth.Name = "numSidePartJambWidth";
-            this.numSidePartJambWidth.ValueType = NumericValueType.PositiveRealNumber;
+            this.numSidePartJambWidth.ValueType = NumericValueType.Common;
             this.numSidePartLineDistance.BackColor = Color.Transparent;
             this.numSidePartLineDistance.LabelWidth = 0x18;
             resources.ApplyResources(this.numSidePartLineDistance, "numSidePartLineDistance");
             this.numSidePartLineDistance.MaxValue = 1.0;
             this.numSidePartLineDistance.Name = "numSidePartLineDistance";
-            this.numSidePartLineDistance.ValueType = NumericValueType.PositiveRealNumber;
+            this.numSidePartLineDistance.ValueType = NumericValueType.Common;
             resources.ApplyResources(this.lblSidePartJambWidth, "lblSidePartJambWidth");
             this.lblSidePartJambWidth.Name = "lblSidePartJambWidth";
             resources.ApplyResources(this.openingMeasurePropertiesControl1, "openingMeasurePropertiesControl1");
@@ -554,7 +554,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // Snapshot of MeasureInUse at load time; the finish handler compares against it
                 // rather than the live value.
                 this.measureInUse = data.MeasureInUse;
-                this.openingMeasurePropertiesControl1.axg(data, false);
+                this.openingMeasurePropertiesControl1.Construct(data, false);
             }
             base.OnInitDialogPage(sender, e);
         }
@@ -568,7 +568,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // another type.
                 if (data == null)
                 {
-                    return UpdateDialogDataResult.Error;
+                    return UpdateDialogDataResult.DataInvalid;
                 }
                 // Set before any control is written, because writing controls raises ValueChanged
                 // and may call back in. Nested calls return None until the flag is cleared below.
@@ -622,9 +622,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 base.updatingDialogData = false;
                 // LoadDialogOnly when data was pushed into the controls, SaveDialogOnly when
                 // controls were written back to data.
-                return (!updateDialogData ? UpdateDialogDataResult.LoadDialogOnly : UpdateDialogDataResult.SaveDialogOnly);
+                return (!updateDialogData ? UpdateDialogDataResult.NoOperation : UpdateDialogDataResult.NoOperation);
             }
-            return UpdateDialogDataResult.None;
+            return UpdateDialogDataResult.NoOperation;
         }
     }
 }

@@ -26,9 +26,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// <param name="doc">Aktuelles aktives Dokument</param>
         /// <param name="foil">Aktuelle aktive Ebene im aktuellen Dokument</param>
         public DoorTool(Document doc, BFoil foil)
-            : base(doc, foil, ResourceHelper.GetString("strDoor"), null, ExclusiveMode.UserActionExclusiveMoves, 1, InsertionDirection.Nearest)
+            : base(doc, foil, ResourceHelper.GetString("strDoor"), null, ExclusiveMode.Exclusive, 1, InsertionDirection.Cursor)
         {
-            adjustAtObjectFlags = SnapOnObjectFlags.Measure;
+            adjustAtObjectFlags = SnapOnObjectFlags.Edge;
             // Selecting a door tool while a single measure-line provider is selected would keep
             // its measure lines showing, so that selection is cleared first.
             if (document.SelectedObjects.Count == 1 && document.SelectedObjects[0] is IShowMeasureLinesProvider)
@@ -154,11 +154,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
             // Outside any wall the cursor shows the default pointer; inside a wall at an invalid
             // spot it shows the "no" pointer, and no outline is drawn in either case.
-            if (insertionWall == null || !ValidPosition)
+            if (InsertionWall == null || !ValidPosition)
             {
                 myCursor.Lines3DClear();
-                myCursor.TypeOfCursor = CursorStandard.CursorType.Plus;
-                FormCursor = insertionWall == null ? Cursors.Default : Cursors.No;
+                myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                FormCursor = InsertionWall == null ? System.Windows.Forms.Cursors.Default : System.Windows.Forms.Cursors.No;
                 return;
             }
 
@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 return;
             }
 
-            FormCursor = Cursors.Default;
+            FormCursor = System.Windows.Forms.Cursors.Default;
 
             // Aktuelle Türposition abfragen
             Poly3ExList polys = door.GetOpeningPolys();
@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 polys.Rotate(Vector3.zeroVector, Vector3.unitZ, door.RefNormalRotationZ);
             }
 
-            myCursor.TypeOfCursor = CursorStandard.CursorType.Cross;
+            myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
             myCursor.Lines3DClear();
             if (polys != null)
             {
@@ -215,14 +215,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
             // A click outside a wall or at an invalid position inserts nothing but still counts as
             // success.
-            if (insertionWall == null || !ValidPosition)
+            if (InsertionWall == null || !ValidPosition)
             {
-                return Result.Success;
+                return Result.Done;
             }
 
             // View managers are switched off during insertion and, in the finally block, switched
             // back on only if this call switched them off.
-            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Interface);
+            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
 
             try          
             {
@@ -231,14 +231,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
                 if (door == null)
                 {
-                    return Result.ErrorState;
+                    return Result.GoOn;
                 }
 
                 door.SetInsertionParent(null);
 
                 // The wall is taken out of the view manager before it gains the door as a child
                 // and put back afterwards, so it is redrawn with the opening.
-                document.ViewManRemove(insertionWall, false);
+                document.ViewManRemove(InsertionWall, false);
                 // [TORVOLIO-1864][10.06.2014]
                 door.Transformation.Reset();
 
@@ -262,8 +262,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     document.ViewManInsert(measureTexts[1], false);
                 }
 
-                insertionWall.AddChildElement(door, false);
-                document.ViewManInsert(insertionWall, false);
+                InsertionWall.AddChildElement(door, false);
+                document.ViewManInsert(InsertionWall, false);
                 // The door is removed and inserted again to redraw it once it is a child of the
                 // wall.
                 document.ViewManRemove(door, false);
@@ -282,7 +282,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 }
             }
 
-            return Result.Success;
+            return Result.Done;
         }
 
         #region ISnapableTool Members

@@ -29,13 +29,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
             if (propsList.Count == 0)
             {
-                propsList.Add(new BaseHoleProperties(HoleType.ClassicHole));
+                propsList.Add(new BaseHoleProperties(HoleType.Wall));
             }
 
             // Ceilings are made visible, since holes can only be placed into a visible ceiling.
             Tool.EnsureVisibiliy(Application.ActiveView, typeof(BaseCeiling));
 
-            BaseHole hole = new BaseHole(doc, null, null, null, Vector3.unitZ, propsList, HoleType.ClassicHole, true);
+            BaseHole hole = new BaseHole(doc, null, null, null, Vector3.unitZ, propsList, HoleType.Wall, true);
             
             cursoringObject = hole;
             HoleCursor holeCursor = new HoleCursor(this);
@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             if (insertionCeiling == null)
             {
                 myCursor.Lines3DClear();
-                myCursor.TypeOfCursor = CursorStandard.CursorType.Plus;
+                myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
                 return;
             }
 
@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 polys.Rotate(Vector3.zeroVector, Vector3.unitX, hole.RefNormalRotationXY);
             }
 
-            myCursor.TypeOfCursor = CursorStandard.CursorType.Cross;
+            myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
             myCursor.Lines3DClear();
             if (polys != null)
             {
@@ -101,13 +101,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             // Views are refreshed before the check, so they update even when the click is outside
             // a ceiling.
-            UpdateAllViews(ViewUpdateReason.ForeignDocument);
+            UpdateAllViews(ViewUpdateReason.InvalidateView);
             if (insertionCeiling == null)
             {
-                return Result.Success;
+                return Result.Done;
             }
 
-            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Interface);
+            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
 
             try
             {
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
                 if (hole == null)
                 {
-                    return Result.ErrorState;
+                    return Result.GoOn;
                 }
 
                 hole.SetInsertionParent(null);
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 Logging.Log(this, x);
             }
             finally { if (viewManagersDisabled) document.EnableAllViewMans(true); }
-            return Result.Success;
+            return Result.Done;
         }
     }
 }

@@ -72,12 +72,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
          // controls back into the data.
          if (updatingDialogData == true)
          {
-            return UpdateDialogDataResult.PartOfUpdate;
+            return UpdateDialogDataResult.DataValidated;
          }
          BaseHoleProperties props = this.Data as BaseHoleProperties;
          if ( props == null)
          {
-            return UpdateDialogDataResult.Error;
+            return UpdateDialogDataResult.DataInvalid;
          }
 
          updatingDialogData = true;
@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             props.ParapetHeight = edtParapetHeight.Value;
             props.ContourShape = (BaseHoleProperties.ContourType) optContourType.CheckedIndex;
 
-            result = UpdateDialogDataResult.DataChanged;
+            result = UpdateDialogDataResult.DataValidated;
          }
          else
          {// from data to page
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // values 0, 1 and 2 in that order.
             optContourType.CheckedIndex = (int) props.ContourShape;
 
-            result = UpdateDialogDataResult.PageChanged;
+            result = UpdateDialogDataResult.DialogUpdated;
          }
          ConfigPage (props);
          updatingDialogData = false;

@@ -63,13 +63,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
          // A nested call during an update is reported as part of it and changes nothing.
          if (updatingDialogData == true)
          {
-            return UpdateDialogDataResult.PartOfUpdate;
+            return UpdateDialogDataResult.DataValidated;
          }
 
          HoleRepresentationProperties repProps = Data as HoleRepresentationProperties;
          if (repProps == null)
          {
-            return UpdateDialogDataResult.Error;
+            return UpdateDialogDataResult.DataInvalid;
          }
 
          updatingDialogData = true;
@@ -80,11 +80,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
          {
             if (updateDialogData == true)
             {// from page to data
-               result = UpdateDialogDataResult.DataChanged;
+               result = UpdateDialogDataResult.DataValidated;
             }
             else
             {// from data to page
-               result = UpdateDialogDataResult.PageChanged;
+               result = UpdateDialogDataResult.DialogUpdated;
             }
 
             ConfigPage (repProps);

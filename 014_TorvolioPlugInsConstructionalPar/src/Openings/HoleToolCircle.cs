@@ -10,7 +10,6 @@ using Torvolio.CyCore.Collections;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Openings;
-using Torvolio.CaltaRa.Geometry2D;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
@@ -42,7 +41,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// <param name="holeType">Hole type.</param>
 		public HoleToolCircle (Document doc, BFoil foil, string undoText,
             Cursor cursor, ExclusiveMode exclusiveMode, HoleType holeType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolCircle.CircleType.Diametral, false)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 2, ToolCircle.CircleType.CenterDiameter, false)
 		{
 			// The circle is not tied to the working plane because it is placed on the face of the
 			// wall or ceiling it is inserted into.
@@ -65,7 +64,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			baseProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseHole), (int)holeType);
 			if (baseProps.Count == 0)
 			{
-				Logging.Log(this, "HoleToolCircle", "No base properties registered!", LoggingType.ErrorDebug);
+				Logging.Log(this, "HoleToolCircle", "No base properties registered!", LoggingType.Error);
 				// A fallback set is added so the tool still works without registered properties;
 				// it is always of ceiling type, whatever holeType is.
 				baseProps.Add(new BaseHoleProperties(HoleType.Ceiling));
@@ -95,7 +94,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
             MessageBox.Show(Application.MDIWindow, ResourceHelper.GetString ("msgHoleWithoutInsertionObject"),
                ResourceHelper.GetString ("strHoleHowCircle"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-				return Tool.Result.None;
+				return Tool.Result.GoOn;
 			}
 
 			// The element is taken at every click, so the last point decides which element
@@ -105,7 +104,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// There is an insertion object available. Transfer the point.
 			Tool.Result result = base.TransferPoint(point);
 
-			if (result == Tool.Result.Finish)
+			if (result == Tool.Result.Done)
 			{
 				if (insertionObject == null)
 				{
@@ -115,7 +114,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					// circle pending.
 					Points.Clear();
 					Count = 0;
-					return Tool.Result.None;
+					return Tool.Result.GoOn;
 				}
 
             BaseCeiling ceiling = null;
@@ -143,7 +142,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             {// The circle is too small.
                Points.Clear ();
                Count = 0;
-               return Tool.Result.None;
+               return Tool.Result.GoOn;
             }
 
             Plane viewPlane = null;
@@ -189,10 +188,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				Points.Clear ();
 				Count = 0;
 
-				return Tool.Result.None;
+				return Tool.Result.GoOn;
 			}
 
-			return Tool.Result.None;
+			return Tool.Result.GoOn;
 		}
 
 		#endregion

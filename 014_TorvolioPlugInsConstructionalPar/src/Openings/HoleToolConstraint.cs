@@ -14,7 +14,6 @@ using Torvolio.CyVisu.Collections;
 using System.Windows.Forms;
 using Torvolio.PrilaZo;
 using Torvolio.CyCore.Collections;
-using Torvolio.CaltaRa.Elements.Beam;
 
 
 namespace Torvolio.PlugIns.ConstructionalParts.Openings

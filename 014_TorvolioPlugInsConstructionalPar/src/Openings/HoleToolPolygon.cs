@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// </summary>
 		public HoleToolPolygon(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode,
 			HoleType holeType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Contour)
+			: base(doc, foil, undoText, cursor, exclusiveMode, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Polygon)
 		{
 			// Points must be allowed off the working plane so they can lie on walls and ceilings.
 			restrictToWorkingPlane = false;
@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// is constructed with HoleType.Ceiling whatever holeType is.
 			if (_propsList.Count == 0)
 			{
-				Logging.Log(this, "HoleToolPolygon", "No base properties registered!", LoggingType.Info);
+				Logging.Log(this, "HoleToolPolygon", "No base properties registered!", LoggingType.Information);
 				_propsList.Add(new Torvolio.CaltaRa.Elements.Openings.BaseHoleProperties(HoleType.Ceiling));
 			}
 			_insertionObject = null;
@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 			return result;
 		}
@@ -105,27 +105,27 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				MessageBox.Show(Application.MDIWindow, ResourceHelper.GetString("msgHoleWithoutInsertionObject"), 
 					ResourceHelper.GetString("strHoleHowPolygon"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 			//tool is still running - collect points
 			this._insertionObject = this._originalInsertionObj;
 			Tool.Result result = base.TransferPoint(point);
-			if (result == Tool.Result.Completed)
+			if (result == Tool.Result.Done)
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 			return result;
 		}
 		public override Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Tool.Result.Completed)
+			if (result == Tool.Result.Done)
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 			return result;
 		}
@@ -245,7 +245,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// </summary>
 		public HoleToolRectangle(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode,
 			HoleType holeType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Edge)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Rectangle2Point)
 		{
 			restrictToWorkingPlane = false;
 			_holeType = holeType;
@@ -265,7 +265,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// As in the polygon tool, the added default uses HoleType.Ceiling.
 			if (_propsList.Count == 0)
 			{
-				Logging.Log(this, "HoleToolRectangle", "No base properties registered!", LoggingType.Info);
+				Logging.Log(this, "HoleToolRectangle", "No base properties registered!", LoggingType.Information);
 				_propsList.Add(new Torvolio.CaltaRa.Elements.Openings.BaseHoleProperties(HoleType.Ceiling));
 			}
 			_insertionObject = null;
@@ -288,13 +288,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				MessageBox.Show(Application.MDIWindow, ResourceHelper.GetString("msgHoleWithoutInsertionObject"), 
 					ResourceHelper.GetString("strHoleHowRect"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 			// Refreshed before every point, so the object under the latest click becomes the
 			// target.
 			this._insertionObject = this._originalInsertionObj;
 			Tool.Result result = base.TransferPoint(point);
-			if (result == Tool.Result.Completed)
+			if (result == Tool.Result.Done)
 			{
 				//case of missing insertion object
 				if (this._insertionObject == null)
@@ -305,7 +305,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					// rectangle starts empty.
 					Points.Clear();
 					Count = 0;
-					return Tool.Result.Finished;
+					return Tool.Result.Done;
 				}
 				//Ceiling or Wall
 				BaseCeiling ceiling = null;
@@ -342,7 +342,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				{
 					Points.Clear();
 					Count = 0;
-					return Tool.Result.Finished;
+					return Tool.Result.Done;
 				}
 				//project to xy plane
 				Plane viewPlane = null;
@@ -385,10 +385,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				}
 				Points.Clear();
 				Count = 0;
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
 			// Any point before completion also returns Finished.
-			return Tool.Result.Finished;
+			return Tool.Result.Done;
 		}
 		public BConstructionalElement CurrentInsertionObject
 		{

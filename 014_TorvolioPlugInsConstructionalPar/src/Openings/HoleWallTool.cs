@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// Val. Constructor
 		/// </summary>
 		public HoleWallTool(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 1, InsertionDirection.BothSides)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 1, InsertionDirection.OutSide)
 		{
 			// Clearing a single selection that shows measure lines removes their clones before the
 			// cursor object is built.
@@ -47,7 +47,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				pcl.Add(new BaseHoleProperties(HoleType.Wall));
 			}
 			// The cursor hole has no parent yet; it is cloned for each insertion.
-			this.cursoringObject = new CyAEC.Elements.BaseHole(doc, null, null, null, Vector3.zeroVector, pcl, HoleType.Wall, true);
+			this.cursoringObject = new CaltaRa.Elements.BaseHole(doc, null, null, null, Vector3.zeroVector, pcl, HoleType.Wall, true);
 			UpdateToggleOffsets();
 			HoleCursor windowCursor = new HoleCursor(this);
 			windowCursor.Cursor3D = SceneManager.CreateGroupNode();
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			if (this.InsertionWall == null || !this.ValidPosition)
 			{
 				windowCursor.Lines3DClear();
-				windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.NotAllowedCursor;
+				windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.None;
 				if (this.InsertionWall != null)
 				{
 					this.FormCursor = System.Windows.Forms.Cursors.No;
@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				// hole.
 				solidLines3D.Rotate(CyMath.Vector3.zeroVector, CyMath.Vector3.unitZ, hole.RefNormalRotationZ);
 			}
-			windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.AutomaticCursorTransformation;
+			windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.CrossWire;
 			windowCursor.Lines3DClear();
 			if (solidLines3D != null)
 			{
@@ -182,16 +182,16 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			base.TransferPoint(point);
 			if (this.InsertionWall == null || !this.ValidPosition)
 			{
-				return Tool.Result.Finished;
+				return Tool.Result.Done;
 			}
-			bool viewManich = document.DisableAllViewMans(ViewManEnableToggleFlags.None | ViewManEnableToggleFlags.KeepViewManFromErasing);
+			bool viewManich = document.DisableAllViewMans(ViewManEnableToggleFlags.None | ViewManEnableToggleFlags.None);
 			try
 			{
 				// A clone is inserted so the cursor object stays reusable for the next hole.
 				BaseHole hole = this.cursoringObject.Clone() as BaseHole;
 				if (hole == null)
 				{
-					return Tool.Result.NotAppropriateTarget;
+					return Tool.Result.GoOn;
 				}
 				hole.SetInsertionParent(null);
 				// erase insertion parent from screen
@@ -216,7 +216,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					document.EnableAllViewMans(true);
 				}
 			}
-			return Torvolio.CyCore.Tools.Tool.Result.Finished;
+			return Torvolio.CyCore.Tools.Tool.Result.Done;
 		}
 	}
 }

@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			if (!openingProps.ShowMeasure && !openingProps.MeasureInUse)
 			{
 				var e = new CyDialogDefaultsEventArgs();
-				e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.ConfigCategoryTypeInvalid, openingProps)];
+				e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, openingProps)];
 				openingProps.ReadDefaults(e);
 			}
 			// Each assignment below fires a changed handler; the flag stops OnVisualDataChanged
@@ -96,9 +96,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.chkRound05.Checked = openingProps.RoundLastPlace05;
 			this.numeditLineLength.Value = openingProps.MeasureLineLength;
 			this.chkAutoLength.Checked = openingProps.AutoMeasureLineLength;
-			this.optInside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationInsideOfOpening;
-			this.optHalfOverlapping.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationHalfOverlappingOpening;
-			this.optOutside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationOutsideOfOpening;
+			this.optInside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.Inside;
+			this.optHalfOverlapping.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.Overlapping;
+			this.optOutside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.Outside;
 			// The checkbox shows the opposite of InverseMeasureLineDir: checked means the line
 			// follows the opening's direction.
 			this.chkOpeningDir.Checked = !openingProps.InverseMeasureLineDir;
@@ -124,7 +124,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				{
 					// Any custom setting clears the nominal-dimension-only flag, so the measure is
 					// no longer restricted to that form.
-					openingProps.MeasureFlags &= ~OpeningRepresentationProperties.MeasureRepresentation.MeasureRepresentationDisplayOnlyNominalDimension;
+					openingProps.MeasureFlags &= ~OpeningRepresentationProperties.MeasureRepresentation.Show;
 					openingProps.ShowUnit = this.chkShowUnit.Checked;
 					openingProps.GlobalUnit = this.chkUseGlobalUnits.Checked;
 					openingProps.DecimalPlaces = this.cboDecimalPlaces.SelectedIndex;
@@ -136,9 +136,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					openingProps.MeasureLineLength = this.numeditLineLength.Value;
 					openingProps.SuperscriptLastPlace = this.chkSuperscript.Checked;
 
-					if (this.optInside.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationInsideOfOpening;
-					else if (this.optHalfOverlapping.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationHalfOverlappingOpening;
-					else openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationOutsideOfOpening;
+					if (this.optInside.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.Inside;
+					else if (this.optHalfOverlapping.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.Overlapping;
+					else openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.Outside;
 
 					openingProps.InverseMeasureLineDir = !this.chkOpeningDir.Checked;
 				}
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.numeditLineLength.MinValue = -6.2831853071795862;
 			this.numeditLineLength.Name = "numlineLength";
 			this.numeditLineLength.RoundValue = false;
-			this.numeditLineLength.ValueType = CyGUI.Controls.NumericValueType.NumericValueTypeLength;
+			this.numeditLineLength.ValueType = CyGUI.Controls.NumericValueType.Length;
 			this.numeditLineLength.ValueChanged += new System.EventHandler(this.OnVisualDataChanged);
 			// 
 			// label2

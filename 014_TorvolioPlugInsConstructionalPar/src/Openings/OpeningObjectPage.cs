@@ -75,9 +75,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		{
 			// Setting control values below fires OnVisualSubParamChanged, which can call back into
 			// this method; the flag turns that re-entry into a no-op.
-			if (updatingDialogData) return UpdateDialogDataResult.LoopProtection;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 			var data = this.Data as OpeningObjectProperties;
-			if (data == null) return UpdateDialogDataResult.TypeMismatch;
+			if (data == null) return UpdateDialogDataResult.DataTypeInvalid;
 
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -88,13 +88,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				// manual value is kept for when automatic is turned off.
 				data.ElementFloorOffset = this.numElementFloorOffset.Value;
 				data.AutoElementFloorOffset = this.chkAutoElementFloorOffset.Checked;
-				result = UpdateDialogDataResult.FromDialogToData;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
 				this.numElementFloorOffset.Value = data.ElementFloorOffset;
 				this.chkAutoElementFloorOffset.Checked = data.AutoElementFloorOffset;
-				result = UpdateDialogDataResult.FromDataToDialog;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 
 			// Runs in both directions so the offset field's enabled state always matches the
@@ -198,7 +198,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.numElementFloorOffset.Size = ((System.Drawing.Size)(resources.GetObject("numElementFloorOffset.Size")));
 			this.numElementFloorOffset.TabIndex = ((int)(resources.GetObject("numElementFloorOffset.TabIndex")));
 			this.numElementFloorOffset.Value = 1D;
-			this.numElementFloorOffset.ValueType = CyGUI.Controls.NumericValueType.NumericValueTypeLength;
+			this.numElementFloorOffset.ValueType = CyGUI.Controls.NumericValueType.Length;
 			this.numElementFloorOffset.Visible = ((bool)(resources.GetObject("numElementFloorOffset.Visible")));
 			this.numElementFloorOffset.ValueChanged += new System.EventHandler(this.OnVisualSubParamChanged);
 			// 

@@ -12,8 +12,8 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Util;
 
+using static Torvolio.CyMath.Util;
 namespace Torvolio.PlugIns.ConstructionalParts.Openings
 {
 	public class SillPropertiesPage : CyUserDialogPage
@@ -63,12 +63,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// back into this method.
 			if (this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoUpdating;
+				return UpdateDialogDataResult.NoOperation;
 			}
 			SillProperties sillProperties = base.Data as SillProperties;
 			if (sillProperties == null)
 			{
-				return UpdateDialogDataResult.WrongPageIdentifier;
+				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			this.updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -88,7 +88,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				this.currentSill.Angle = this.edtAngle.Value;
 				this.currentSill.BottomUsesAngle = this.chkBottomUsesAngle.Checked;
 				this.currentSill.FrontOrthogonalToTop = this.chkFrontOrthogonalToTop.Checked;
-				result = UpdateDialogDataResult.Success;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -167,19 +167,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.DrawPreview(properties);
 			if (this.currentSill != null)
 			{
-				this.pnlAngle.Enabled = (this.currentSill.Type != SillType.Nonexisting);
+				this.pnlAngle.Enabled = (this.currentSill.Type != SillType.None);
 				this.grpDimensions.Enabled = this.pnlAngle.Enabled;
 				// The pointed-end type does not use the two angle options, so both are disabled
 				// for it.
-				this.chkFrontOrthogonalToTop.Enabled = (this.currentSill.Type != SillType.BoxWithPointedEnd);
+				this.chkFrontOrthogonalToTop.Enabled = (this.currentSill.Type != SillType.Profile);
 				this.chkBottomUsesAngle.Enabled = this.chkFrontOrthogonalToTop.Enabled;
 			}
 			if (properties != null)
 			{
 				// Each material group is disabled when its own sill does not exist, independent of
 				// which sill is selected.
-				this.grpMaterialOutside.Enabled = (properties.Outside.Type != SillType.Nonexisting);
-				this.grpMaterialInside.Enabled = (properties.Inside.Type != SillType.Nonexisting);
+				this.grpMaterialOutside.Enabled = (properties.Outside.Type != SillType.None);
+				this.grpMaterialInside.Enabled = (properties.Inside.Type != SillType.None);
 				if (this.currentSill != null)
 				{
 					this.grpMaterialOutside.Visible = (this.currentSill == properties.Outside);
@@ -201,11 +201,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// affect the preview.
 			double wallThickness = 0.365;
 			double worldSize = wallThickness;
-			if (properties.Outside.Type != SillType.Nonexisting)
+			if (properties.Outside.Type != SillType.None)
 			{
 				worldSize += properties.Outside.ExtendDepth;
 			}
-			if (properties.Inside.Type != SillType.Nonexisting)
+			if (properties.Inside.Type != SillType.None)
 			{
 				worldSize += properties.Inside.ExtendDepth;
 			}
@@ -219,13 +219,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// The wall's lower edge sits at 1 - Height/Width, so it tracks the control's aspect
 			// ratio; its left edge is shifted right by the inside sill's depth so the inside sill
 			// has room to the left, plus the margin.
-			wallPoints.Add(new Vector2(margin + ((properties.Inside.Type != SillType.Nonexisting) ? properties.Inside.ExtendDepth : 0.0), 1.0 - (double)sketchSill.Height / (double)sketchSill.Width));
+			wallPoints.Add(new Vector2(margin + ((properties.Inside.Type != SillType.None) ? properties.Inside.ExtendDepth : 0.0), 1.0 - (double)sketchSill.Height / (double)sketchSill.Width));
 			wallPoints.Add(new Vector2(wallPoints[0].x + wallThickness, wallPoints[0].y));
 			wallPoints.Add(new Vector2(wallPoints[1].x, 0.25));
 			wallPoints.Add(new Vector2(wallPoints[0].x, 0.25));
 			Poly2 polygon = new Poly2(wallPoints);
             var spwall = new SketchPolygon(this.sketchSill, polygon);
-            spwall.Filling.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Hatched;
+            spwall.Filling.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Hatch;
             spwall.Filling.HatchStyle = HatchStyle.LightDownwardDiagonal;
 			this.sketchSill.AddPrimitive(spwall);
 			Vector2List concretePoints = new Vector2List();
@@ -252,7 +252,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		private void DrawSill(Vector2List concretePoints, Vector2List wallPoints, bool outside, SillData sill)
 		{
 			// Nonexisting sills draw nothing, and they also add no depth in DrawPreview.
-			if (sill.Type == SillType.Nonexisting)
+			if (sill.Type == SillType.None)
 			{
 				return;
 			}
@@ -294,7 +294,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                         ImageTiled = true
                     };
 
-            if (sill.Type == SillType.BoxWithPointedEnd)
+            if (sill.Type == SillType.Profile)
 			{
 				sillsketch.LineProps.Width = 2f;
 				if (this.currentSill == sill)
@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			    // For BoxWithPointedEnd the thickness is subtracted from the profile height so the
 			    // angle marker sits on the sloped top, not above it.
 			    double height = profile2D.GetPointMax(AxisType.Y).y - profile2D.GetPointMin(AxisType.Y).y;
-				if (sill.Type == SillType.BoxWithPointedEnd)
+				if (sill.Type == SillType.Profile)
 				{
 					height -= sill.Thickness;
 				}
@@ -320,7 +320,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 var msrangle = new SketchMeasureAngle(this.sketchSill, refPoint, -sill.Angle);
                 msrangle.Offset = outside ? new Vector2(5.0, -5.0) : new Vector2(-5.0, -5.0);
 				msrangle.Alignment = AngleAlignment.DOWN;
-				msrangle.Direction = (outside ? MoveDirection.CounterClockWise : MoveDirection.ClockWise);
+				msrangle.Direction = (outside ? MoveDirection.Left : MoveDirection.Right);
 				this.sketchSill.AddPrimitive(msrangle, this.edtAngle);
 			}
 		}
@@ -444,13 +444,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			resources.ApplyResources(this.lblAngle, "lblAngle");
 			this.lblAngle.Name = "lblAngle";
 			this.edtAngle.BackColor = System.Drawing.Color.Transparent;
-			this.edtAngle.LabelVisibility = LabelVisibility.Hidden;
+			this.edtAngle.LabelVisibility = LabelVisibility.Never;
 			resources.ApplyResources(this.edtAngle, "edtAngle");
 			this.edtAngle.MaxValue = 3.0543;
 			this.edtAngle.MinValue = 1.5708;
 			this.edtAngle.Name = "edtAngle";
 			this.edtAngle.Value = 1.5708;
-			this.edtAngle.ValueType = NumericValueType.Degree;
+			this.edtAngle.ValueType = NumericValueType.Angle;
 			this.grpDimensions.Controls.Add(this.lblExtendRight);
 			this.grpDimensions.Controls.Add(this.lblExtendLeft);
 			this.grpDimensions.Controls.Add(this.lblExtend);
@@ -471,28 +471,28 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.lblThickness.Name = "lblThickness";
 			resources.ApplyResources(this.edtExtendDepth, "edtExtendDepth");
 			this.edtExtendDepth.BackColor = System.Drawing.Color.Transparent;
-			this.edtExtendDepth.LabelVisibility = LabelVisibility.Hidden;
+			this.edtExtendDepth.LabelVisibility = LabelVisibility.Never;
 			this.edtExtendDepth.MaxValue = 1.0;
 			this.edtExtendDepth.Name = "edtExtendDepth";
 			this.edtExtendDepth.Value = 1.0;
 			this.edtExtendDepth.ValueType = NumericValueType.Length;
 			resources.ApplyResources(this.edtExtendRight, "edtExtendRight");
 			this.edtExtendRight.BackColor = System.Drawing.Color.Transparent;
-			this.edtExtendRight.LabelVisibility = LabelVisibility.Hidden;
+			this.edtExtendRight.LabelVisibility = LabelVisibility.Never;
 			this.edtExtendRight.MaxValue = 3.0;
 			this.edtExtendRight.Name = "edtExtendRight";
 			this.edtExtendRight.Value = 1.0;
 			this.edtExtendRight.ValueType = NumericValueType.Length;
 			resources.ApplyResources(this.edtExtendLeft, "edtExtendLeft");
 			this.edtExtendLeft.BackColor = System.Drawing.Color.Transparent;
-			this.edtExtendLeft.LabelVisibility = LabelVisibility.Hidden;
+			this.edtExtendLeft.LabelVisibility = LabelVisibility.Never;
 			this.edtExtendLeft.MaxValue = 3.0;
 			this.edtExtendLeft.Name = "edtExtendLeft";
 			this.edtExtendLeft.Value = 1.0;
 			this.edtExtendLeft.ValueType = NumericValueType.Length;
 			resources.ApplyResources(this.edtThickness, "edtThickness");
 			this.edtThickness.BackColor = System.Drawing.Color.Transparent;
-			this.edtThickness.LabelVisibility = LabelVisibility.Hidden;
+			this.edtThickness.LabelVisibility = LabelVisibility.Never;
 			this.edtThickness.MaxValue = 1.0;
 			this.edtThickness.MinValue = 0.001;
 			this.edtThickness.Name = "edtThickness";
@@ -538,7 +538,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			base.ResumeLayout(false);
 		}
 
-	    private CyAEC.Materials.AECMaterialSelector aecMaterialSelectorInside;
+	    private CaltaRa.Materials.AECMaterialSelector aecMaterialSelectorInside;
 	    private CyCore.Graphics3D.TextureTransformSelector textureTransformSelectorInside;
 	    private SketchDynamic sketchSill;
 	    private Infragistics.Win.Misc.UltraGroupBox grpAppearance;
@@ -558,7 +558,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 	    private NumericEditor edtExtendLeft;
 	    private NumericEditor edtThickness;
 	    private Infragistics.Win.Misc.UltraGroupBox grpMaterialOutside;
-	    private CyAEC.Materials.AECMaterialSelector aecMaterialSelectorOutside;
+	    private CaltaRa.Materials.AECMaterialSelector aecMaterialSelectorOutside;
 	    private CyCore.Graphics3D.TextureTransformSelector textureTransformSelectorOutside;
 	}
 }

@@ -108,11 +108,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoChange;
+                return UpdateDialogDataResult.NoOperation;
 
             BaseWindowProperties bwp = Data as BaseWindowProperties;
             if (bwp == null)
-                return UpdateDialogDataResult.InvalidDataObject;
+                return UpdateDialogDataResult.DataInvalid;
 
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -124,7 +124,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 bwp.ParapetHeight = edtParapetHeight.Value;
                 bwp.LeftHinge = optHinge.CheckedIndex == 0;
                 bwp.ObjectFile = catalogFileSelector.File;
-                result = UpdateDialogDataResult.Apply;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 catalogFileSelector.File = bwp.ObjectFile;
 
                 OnDialogDataChanged(bwp);
-                result = UpdateDialogDataResult.Synchronized;
+                result = UpdateDialogDataResult.DataValidated;
             }
             updatingDialogData = false;
             return result;
@@ -208,10 +208,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     SetDialogWidth(baseOpeningProperties);
                 else if (sender == numElementHeight)
                     SetDialogHeight(baseOpeningProperties);
-                else if (e is WindowHeightDifferenceEventArgs)
+                else if (e is BaseOpeningPropertyChangedEventArgs)
                 {
                     // The height of the window changed (lifting the window)
-                    WindowHeightDifferenceEventArgs args = (WindowHeightDifferenceEventArgs)e;
+                    BaseOpeningPropertyChangedEventArgs args = (BaseOpeningPropertyChangedEventArgs)e;
                     // A lift moves the outer height and the element height by their own separate
                     // differences instead of re-deriving one from the other.
                     edtHeight.Value = edtHeight.Value + args.HeightDifference;
@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
             initiallyFocusedControl = edtWidth;
 
-            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.GenericWindow];
+            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Windows];
 
             edtWidth.ValueChanged += OnWidthHeightChanged;
             edtHeight.ValueChanged += OnWidthHeightChanged;
@@ -347,7 +347,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // A null result is not checked here; this assumes additional element properties are
             // always present in the dialog data.
             AdditionalElementsProperties elemProps = GetAdditionalOpeningElementsProperties();
-            if (elemProps.ShutterType == ShutterType.Slewing)
+            if (elemProps.ShutterType == ShutterType.None)
             {
                 if (ignoreLift && !elemProps.LeaveHeight)
                     return elemProps.Height;
@@ -529,7 +529,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // 
             // catalogFileSelector
             // 
-            catalogFileSelector.Category = CatalogCategoryType.Model;
+            catalogFileSelector.Category = CatalogCategoryType.Objects;
             resources.ApplyResources(catalogFileSelector, "catalogFileSelector");
             catalogFileSelector.Name = "catalogFileSelector";
             catalogFileSelector.SplitButton = false;

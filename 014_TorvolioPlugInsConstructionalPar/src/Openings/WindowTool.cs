@@ -1,18 +1,14 @@
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Attributes;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Text;
 using Torvolio.CyCore.UndoRedo;
-using Torvolio.CyCore.IO;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Providers;
 using Torvolio.CyMath;
-using Torvolio.CyMath.IO;
 using Torvolio.CyMath.Collections;
 
 using Torvolio.CyVisu.Public;
@@ -42,7 +38,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// <param name="doc">Das Dokument in das die Objekte eingefügt werden.</param>
         /// <param name="foil">Die Foil auf die das Werk erstellt wird.</param>
         public WindowTool (Document doc,BFoil foil):
-            this(doc,foil,InsertionDirection.right)
+            this(doc,foil,InsertionDirection.Cursor)
         {		
         }
 
@@ -53,7 +49,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// <param name="foil">Die Foil auf die das Objekt erstellt wird.</param>
         /// <param name="insertionDir">The insertion direction of the window.</param>
         public WindowTool (Document doc,BFoil foil, InsertionDirection insertionDir):
-            base(doc,foil,ResourceHelper.GetString("strWindow"),null,ExclusiveMode.normal,1,insertionDir)
+            base(doc,foil,ResourceHelper.GetString("strWindow"),null,ExclusiveMode.Exclusive,1,insertionDir)
         {		
            
             // A single selected object that shows measure lines is deselected, presumably so its
@@ -218,7 +214,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     polys.Rotate(Vector3.zeroVector, Vector3.unitZ, cursoredWindow.RefNormalRotationZ);
                 }
 
-                wCursor.TypeOfCursor = CursorStandard.CursorType.normal;
+                wCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
                 wCursor.Lines3DClear();
 
                 if (polys != null)
@@ -230,14 +226,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             {
                 wCursor.Lines3DClear();
 
-                wCursor.TypeOfCursor = CursorStandard.CursorType.no;
+                wCursor.TypeOfCursor = CursorStandard.CursorType.None;
                 this.FormCursor = System.Windows.Forms.Cursors.No;
             }
             else
             {
                 wCursor.Lines3DClear();
 
-                wCursor.TypeOfCursor = CursorStandard.CursorType.no;
+                wCursor.TypeOfCursor = CursorStandard.CursorType.None;
                 FormCursor = System.Windows.Forms.Cursors.Default;
             }
             
@@ -272,7 +268,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // running and nothing is inserted.
             if ((InsertionWall == null) || (!this.ValidPosition))
             {
-                return Result.ok;
+                return Result.GoOn;
             }
 
             // Each click inserts a clone, so the cursoring window stays free for the next
@@ -281,19 +277,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             
             if (win == null)
             {
-               return Result.invalidState;
+               return Result.GoOn;
             }
 
             // View updates are suspended while the window is inserted; they are re-enabled in the
             // finally block only if this call reported that it disabled them, so a caller that had
             // already disabled them keeps that state.
-            bool b = document.DisableAllViewMans(ViewManEnableToggleFlags.updateMask);
+            bool b = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
 
             try
             {
                 // Everything from here to CloseEntry forms one grouped undo entry, so inserting
                 // the window, its sill text and its wall link is undone as a single step.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.grouping,undoText);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.GroupObjects,undoText);
 
                 // zwischenzeitlich Parent auf null setzen
                 // (wegen Transformation sonst Verschiebung der gesamten Wand)
@@ -341,7 +337,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     }
                 }
 
-                document.Insert(win,this.foil, Document.UndoMode.undoable);
+                document.Insert(win,this.foil, Document.UndoMode.CreateItem);
                 InsertionWall.AddChildElement(win, false);
 
                 if (blockText != null)
@@ -381,7 +377,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 }
             }
             
-            return Result.ok;
+            return Result.GoOn;
         }
 
         #endregion
@@ -417,7 +413,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             get
             {
-                return ToolSnapOptions.none;
+                return ToolSnapOptions.None;
             }
         }
         #endregion

@@ -409,13 +409,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     // controls are set up.
                     this.props.Materials.InstantiateVisuMaterials(false);
                     this.props.Materials.UpdateVisuMaterials(this.visualizationMaterials);
-                    this.railingCatalogSelector.Category = CatalogCategoryType.Object;
-                    this.railingCatalogSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Railing];
-                    this.objectFileSelector.Category = CatalogCategoryType.Undefined;
+                    this.railingCatalogSelector.Category = CatalogCategoryType.Objects;
+                    this.railingCatalogSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Railings];
+                    this.objectFileSelector.Category = CatalogCategoryType.Objects;
                     this.objectFileSelector.File = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetAbsolutePath(this.props.ObjFile);
-                    this.finalFileSelector.Category = CatalogCategoryType.Undefined;
+                    this.finalFileSelector.Category = CatalogCategoryType.Objects;
                     this.finalFileSelector.File = Path.Combine(GlobalConfig.CatalogPath, this.props.FinalFile);
-                    this.customFillingSelector.Category = CatalogCategoryType.Undefined;
+                    this.customFillingSelector.Category = CatalogCategoryType.Objects;
                     IORegister triangularGridIO = IOManager.IORegistry[CyFileType.TriangularGrid];
                     this.customFillingSelector.File = triangularGridIO.DefaultPaths.GetAbsolutePath(@"*Aussen\Haus\Balkon\Fuellung\fuellung1.cyg");
                 }
@@ -481,14 +481,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             // here, and while the flag is set those calls return NoDialogDataUpdated instead of
             // rebuilding the page and preview again.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoDialogDataUpdated;
+                return UpdateDialogDataResult.NoOperation;
             this.updatingDialogData = true;
             if (this.props == null)
             {
                 // The flag is cleared before this early return, so a page with no railing data
                 // does not stay locked.
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.PageNotInitialized;
+                return UpdateDialogDataResult.NoOperation;
             }
             UpdateDialogDataResult dialogDataUpdated;
 
@@ -591,7 +591,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.verticalBarOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
                 this.verticalBarOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
                 this.verticalBarWithFastener.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
-                dialogDataUpdated = UpdateDialogDataResult.PageUpdated;
+                dialogDataUpdated = UpdateDialogDataResult.DialogUpdated;
             }
             else
             {
@@ -748,7 +748,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     ? ProfileType.Circular
                     : (this.poleBasicRect.Checked ? ProfileType.Rectangular : ProfileType.Polygon);
                 this.curSeg.Pole.SwapBaseDir = this.swapPoleBaseDir.Checked;
-                dialogDataUpdated = UpdateDialogDataResult.DialogDataUpdated;
+                dialogDataUpdated = UpdateDialogDataResult.DialogUpdated;
             }
             // The enable state below runs after both directions of the update, so the controls
             // always match the current data. When a control's Enabled is set more than once, the

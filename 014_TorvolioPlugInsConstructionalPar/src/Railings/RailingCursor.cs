@@ -3,11 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using Torvolio.CaltaRa.Elements.Railing;
-using Torvolio.CaltaRa.Synthesis;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
-using Torvolio.CyCore.BaseStaggers;
-using Torvolio.CyCore.BFoils;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
@@ -15,16 +11,10 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.ConvexHull;
-using Torvolio.CyMath.Geo3D.Projection._2D;
-using Torvolio.CyMath.Util;
-using Torvolio.CyMath.Visu;
-using Torvolio.CyMath.SSave;
+using static Torvolio.CyMath.Util;
 using Torvolio.PlugIns.ConstructionalParts.Resources;
-using Torvolio.CyMath.Geo3D.Tessellation;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
-using Torvolio.CaltaRa.Elements.ElementGeometry;
 #endregion
 
 namespace Torvolio.PlugIns.ConstructionalParts.Railings

@@ -4,29 +4,18 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.PathConstruction;
-using Torvolio.CaltaRa.Elements.Presets;
-using Torvolio.CaltaRa.Elements.Presets.Render;
 using Torvolio.CaltaRa.Elements.Railing;
-using Torvolio.CaltaRa.Synthesis;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Tools.Snaps;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
-using Torvolio.CyMath.Function;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
-using Torvolio.CyMath.Geo3D.ConvexHull;
-using Torvolio.CyMath.Geo3D.Projection._2D;
 using Torvolio.PlugIns.ConstructionalParts.Resources;
-using Torvolio.CyMath.Util;
-using Torvolio.CyMath.Visu;
-using Torvolio.CyMath.SSave;
-using Torvolio.CyMath.Geo3D.Sketching;
+using static Torvolio.CyMath.Util;
 using Torvolio.PrilaZo;
 using Torvolio.CyVisu.Public;
 
@@ -53,7 +42,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 	    #region Construction
 
 	    public RailingToolPolygon( Document doc, BFoil foil, bool closedPoly )
-		: base( doc, foil, Strings.strHandrail, default( Torvolio.CyCore.Cursors.Cursor ), ExclusiveMode.On, closedPoly ? PolyType.Closed : PolyType.Open )
+		: base( doc, foil, Strings.strHandrail, default( Torvolio.CyCore.Cursors.Cursor ), ExclusiveMode.Exclusive, closedPoly ? PolyType.Closed : PolyType.Open )
 		{
 		restrictToWorkingPlane = true;
 
@@ -130,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		    {
 		    CreateRailing();
 		    
-		    return Result.Success;
+		    return Result.Done;
 		    }
 
 		return success;
@@ -206,12 +195,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 			}
 		    }
 		// Otherwise Transfer keeps the tool collecting points.
-		if( result == Result.Success && Poly.IsValid)
+		if( result == Result.Done && Poly.IsValid)
 		    { 
 		    CreateRailing();
-		    return Result.Success ;
+		    return Result.Done ;
 		    }
-		return Result.Transfer;
+		return Result.Point;
 		}
 
 	    /// <summary>
@@ -280,7 +269,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		// A received polyline ends the tool without further clicks.
 		if( resultingPoly != null )
 		    {
-		    return Result.Success;
+		    return Result.Done;
 		    }
 
 		return base.TransferObject();
@@ -304,14 +293,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		    inputModes[Poly.PointCount - 1] = mode;
 		    }
 
-		UpdateAllViews( ViewUpdateReason.ToolTip );
+		UpdateAllViews( ViewUpdateReason.ReplaceCursor );
 		}
 
 	    public override void UpdateAllViews( ViewUpdateReason reason )
 		{
 
 
-		if( reason == ViewUpdateReason.ToolTip )
+		if( reason == ViewUpdateReason.ReplaceCursor )
 		    {
 		    RailingCursor cI = cursor as RailingCursor;
 		    if( cI != null )
@@ -339,10 +328,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		{
 		Result result = base.OnKeyDown( sender, e, viewMap );
 
-		if( result == Result.Success )
+		if( result == Result.Done )
 		    {
 		    CreateRailing();
-		    return Result.Success;
+		    return Result.Done;
 		    }
 		else if( e.KeyData == Keys.Escape )
 		    {

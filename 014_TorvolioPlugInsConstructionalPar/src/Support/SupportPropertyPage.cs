@@ -8,13 +8,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 	using Torvolio.CaltaRa.Elements.Support;
 	using Torvolio.CaltaRa.Materials;
 	using Torvolio.CyCore;
-	using Torvolio.CyCore.Base;
 	using Torvolio.CyCore.Graphics3D;
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyGUI.Controls;
 	using Torvolio.CyGUI.Drawing;
 	using Torvolio.CyMath;
-	using Torvolio.PrilaZo.Images;
 
 	/// <summary>
 	/// 	Property page for constructional parts of class Support.
@@ -221,14 +219,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			// loading.
 			if( updatingDialogData )
 			{
-				return UpdateDialogDataResult.None;
+				return UpdateDialogDataResult.NoOperation;
 			}
 
 			BaseSupportProperties suppProps = Data as BaseSupportProperties;
 
 			if( suppProps == null )
 			{
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			updatingDialogData = true;
@@ -244,7 +242,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 				suppProps.Depth = this.edtDepth.Value;
 				suppProps.Height = this.edtHeight.Value;
 
-				ret = UpdateDialogDataResult.Data;
+				ret = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -255,7 +253,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 				this.edtDepth.Value = suppProps.Depth;
 				this.edtHeight.Value = suppProps.Height;
 
-				ret = UpdateDialogDataResult.Dialog;
+				ret = UpdateDialogDataResult.DialogUpdated;
 			}
 
 			// Runs in both directions so the height editor is enabled only while a fixed height is

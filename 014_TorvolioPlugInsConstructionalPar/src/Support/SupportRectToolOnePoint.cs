@@ -4,9 +4,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 	using Torvolio.CaltaRa.Elements;
 	using Torvolio.CaltaRa.Elements.Support;
 	using Torvolio.CyCore;
-	using Torvolio.CyCore.Base;
 	using Torvolio.CyCore.Cursors;
-	using Torvolio.CyCore.EditResults;
 	using Torvolio.CyCore.Tools;
 	using Torvolio.CyMath;
 	using Torvolio.CySolid;
@@ -25,7 +23,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 
 			if( this.props == null )
 			{
-				this.props = new BaseSupportProperties( SupportType.Beam, true );
+				this.props = new BaseSupportProperties( SupportType.Rectangular, true );
 			}
 
 			// init height

@@ -7,7 +7,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 	using Torvolio.CyCore;
 	using Torvolio.CyCore.Collections;
 	using Torvolio.CyCore.Cursors;
-	using Torvolio.CyCore.EditResults;
 	using Torvolio.CyCore.Graphics3D;
 	using Torvolio.CyCore.Tools;
 	using Torvolio.CyGUI.Base;
@@ -30,10 +29,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 		public SupportToolOnePoint( Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode )
 			: base( doc, foil, undoText, null, exclusiveMode )
 		{
-			this.adjustAtObjectFlags = SnapOnObjectFlags.SnapPointOnPolys;
+			this.adjustAtObjectFlags = SnapOnObjectFlags.Edge;
 
 			// use dynamic visualization cursor
-			this.cursor = new DynamicVisualizationCursor( this, CursorStandard.CursorType.Position0 );
+			this.cursor = new DynamicVisualizationCursor( this, CursorStandard.CursorType.CrossWire );
 		}
 
 		#region Tool member overrides
@@ -60,7 +59,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			base.TransferPoint( point );
 
 			// make sure ViewPlan marks will not be shown in ViewProp while tool is active
-			bool viewManagerMarkersTemporarilyDisabled = document.DisableAllViewMans( ViewManEnableToggleFlags.Marker );
+			bool viewManagerMarkersTemporarilyDisabled = document.DisableAllViewMans( ViewManEnableToggleFlags.None );
 
 			try
 			{
@@ -76,7 +75,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 					// With auto height the support spans from the layer to the storey's structural
 					// level at the placed point; the value is absolute, hence the subtraction
 					// below. Example: level 3.0, layer at 0.5 gives a height of 2.5.
-					props.Height = story.LevelAtPos( new Vector2( this.currentPoint ), StoryLevelType.Structure, true );
+					props.Height = story.LevelAtPos( new Vector2( this.currentPoint ), StoryLevelType.StoryTopLevel, true );
 
 					// make relative - hack - forget about special case of level ref in BStoryForAttached
 					BFoilAEC foilAec = this.foil as BFoilAEC;
@@ -115,7 +114,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			}
 
 			// Returns None so the tool stays active for placing further supports.
-			return Result.None;
+			return Result.GoOn;
 		}
 		#region CyUserTool and Tool virtual function implementation
 		/// <summary>
@@ -147,7 +146,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 
 				// update visualization
 				base.ResetToggleOffsets();
-				this.cursoringSupport.AddToggleOffsets( this.toggleOffsets, Modifications.Position | Modifications.Orientation | Modifications.TensorialShape );
+				this.cursoringSupport.AddToggleOffsets( this.toggleOffsets, Modifications.Position | Modifications.Orientation | Modifications.Transform );
 				UpdateCursor();
 			}
 		}
@@ -164,7 +163,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			this.cursoringSupport = new BaseSupport( this.document, Vector3.zeroVector, this.props );
 
 			// update position with toggle offset
-			this.cursoringSupport.AddToggleOffsets( this.toggleOffsets, Modifications.Position | Modifications.Orientation | Modifications.TensorialShape );
+			this.cursoringSupport.AddToggleOffsets( this.toggleOffsets, Modifications.Position | Modifications.Orientation | Modifications.Transform );
 
 			UpdateCursor();
 		}
@@ -178,7 +177,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			if( cur != null )
 			{
 				// This is a no-op unless the cursor is a DynamicVisualizationCursor.
-				cur.TypeOfCursor = CursorStandard.CursorType.Crosshair;
+				cur.TypeOfCursor = CursorStandard.CursorType.CrossWire;
 				cur.Lines3DClear();
 
 				// show cursor also in ViewPlan

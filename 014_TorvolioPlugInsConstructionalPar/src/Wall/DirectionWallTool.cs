@@ -15,18 +15,18 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
     public class DirectionWallTool : ChooseWallTool
     {
         public DirectionWallTool(Document doc, BFoil foil, string undoText) :
-            base(doc, foil, undoText, ChooseType.WALL)
+            base(doc, foil, undoText, ChooseType.Wall)
         {
-            exclusivityMode = ExclusiveMode.None;
+            exclusivityMode = ExclusiveMode.Nestable;
         }
 
         protected override Tool.Result TransferPoint(Vector3 point)
         {
             if (CurrentWall == null)
-                return Tool.Result.Success;
+                return Tool.Result.Done;
             // The click is ignored while the undo manager holds a current entry.
             if (document.DocUndoManager.CurrentEntry != null)
-                return Tool.Result.NoAction;
+                return Tool.Result.GoOn;
 
             // View updates are off during the mirror. The finally block turns them back on only if
             // they were on before, and does so even when the mirror throws.
@@ -43,10 +43,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 if (viewmansWereEnabled)
                     document.EnableAllViewMans(true);
-                UpdateAllViews(ViewUpdateReason.NewCursorPosition);
+                UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             }
 
-            return Tool.Result.Success;
+            return Tool.Result.Done;
         }
 
         protected override void CreateCursorLines3D(IViewMapGeo viewMap)

@@ -53,12 +53,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // Guards against nested calls while a copy between the page and the data is running.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.Ok;
+                return UpdateDialogDataResult.DataValidated;
             }
 
             if (!(Data is BaseWallProperties Props))
             {
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             updatingDialogData = true;
@@ -70,12 +70,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (updateDialogData)
             {
                 Props.WallFaceLineProps[0].CopyValuesFrom(prvLineProps.LineProperties);
-                okresult = UpdateDialogDataResult.Update;
+                okresult = UpdateDialogDataResult.DataValidated;
             }
             else
             {
                 prvLineProps.LineProperties.CopyValuesFrom(Props.WallFaceLineProps[0]);
-                okresult = UpdateDialogDataResult.Refresh;
+                okresult = UpdateDialogDataResult.DialogUpdated;
             }
 
             updatingDialogData = false;

@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
                 e.ConfigCategory =
                     (CyConfigCategory)
-                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Objects, wallProps)];
+                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Object, wallProps)];
                 wallProps.ReadDefaults(e);
             }
             // Walls without materials get defaults before the preview materials are built from
@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
                 e.ConfigCategory =
                     (CyConfigCategory)
-                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Objects, layoutProps)];
+                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Object, layoutProps)];
                 layoutProps.ReadDefaults(e);
             }
             layoutProps.Materials.InstantiateVisuMaterials(true);
@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         protected override Result TransferPoint(Vector3 point)
         {
             // A wall is inserted only when the base tool reports a complete point pair.
-            if (base.TransferPoint(point) == Result.Complete)
+            if (base.TransferPoint(point) == Result.Done)
             {
                 BStory story = AECManager.GetStoryFromFoil(document, foil);
                 if (story == null)
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 }
             }
             // Always reports InProgress so the tool stays active for further walls.
-            return Result.InProgress;
+            return Result.GoOn;
         }
 
         public override BasePropertiesCollList Properties

@@ -7,15 +7,12 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.Controls.Grid;
-using Torvolio.CyGUI.Controls.Native;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyVisu.Public;
-using Torvolio.CyVisu.Public.Materials;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Wall
 {

@@ -6,7 +6,6 @@ using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Cursors;
-using Torvolio.CyCore.Cursors.MouseCursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
@@ -29,9 +28,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         private readonly bool hasToolControlHint;
 
         public ExtendWallTool(Document doc, BFoil foil, string undoText, bool showOptionsControl)
-            : base(doc, foil, undoText, ChooseType.AllTypes)
+            : base(doc, foil, undoText, ChooseType.Wall)
         {
-            exclusivityMode = ExclusiveMode.Single;
+            exclusivityMode = ExclusiveMode.Exclusive;
             hasToolControlHint = showOptionsControl;
             // Swaps the generic choose-object constraint for the extend-wall one so snapping
             // follows the extend rules.
@@ -49,7 +48,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public override Result Finish(bool aborted)
         {
             Result result = base.Finish(aborted);
-            if (!aborted && result == Result.Complete)
+            if (!aborted && result == Result.Done)
                 DoExtendWall();
             return result;
         }
@@ -64,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         {
             base.OnDeactivate(result);
 
-            UpdateAllViews(ViewUpdateReason.ShowingToolCursor);
+            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             HighlightWalls(false);
         }
 
@@ -106,10 +105,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (wallDirection == null || !wallDirection.NearEqual(newDir))
             {
                 wallDirection = newDir;
-                UpdateAllViews(ViewUpdateReason.ShowingToolBaseScreenLinesDirect);
+                UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             }
 
-            return Result.InProgress;
+            return Result.GoOn;
         }
 
         public override void SetStatusbarText()
@@ -138,10 +137,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // First click picks the wall; later clicks give the new end point.
             if (wall == null)
             {
-                if (base.TransferPoint(point) == Result.Continue)
+                if (base.TransferPoint(point) == Result.GoOn)
                 {
                     if (CurrentWall == null)
-                        return Result.InProgress;
+                        return Result.GoOn;
 
                     wall = CurrentWall;
 
@@ -157,7 +156,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         if (wall.HasFixedIntersection(true))
                         {
                             wall = null;
-                            return Result.InProgress;
+                            return Result.GoOn;
                         }
 
                         startAtP1 = true;
@@ -171,7 +170,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         if (wall.HasFixedIntersection(false))
                         {
                             wall = null;
-                            return Result.InProgress;
+                            return Result.GoOn;
                         }
                         wallStartPoint = new Vector3(wall.CenterLine.p1);
                         wallPoint2 = perpPoint;
@@ -197,27 +196,27 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     }
                 }
                 // From now on snapping targets only start and end points of objects.
-                adjustAtObjectFlags = SnapOnObjectFlags.StartPoint | SnapOnObjectFlags.EndPoint;
-                return Result.InProgress;
+                adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Vertex;
+                return Result.GoOn;
             }
             // Im Nachhinein neuer Endpunkt für die Wand
             if (document.DocUndoManager.CurrentEntry != null)	// to terminate the command
-                return Result.Complete;
+                return Result.Done;
 
             // A zero-length move is ignored and the tool keeps waiting.
             if (c != null && c.CurrentWallPoint1.NearEqual(c.CurrentWallPoint2))
-                return Result.InProgress;
+                return Result.GoOn;
 
             wallPoint2 = c != null ? c.CurrentWallPoint2 : null;
             DoExtendWall();
-            return Result.InProgress;
+            return Result.GoOn;
         }
 
         protected override void CreateCursorLines3D(IViewMapGeo viewMap)
         {
             base.CreateCursorLines3D(viewMap);
 
-            FormCursor = Cursors.Default;
+            FormCursor = System.Windows.Forms.Cursors.Default;
 
             if (CurrentWall == null)
             {
@@ -263,7 +262,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 line = new Line3(new Vector3(p2, CurrentWall.LowerLevel), new Vector3(p3, CurrentWall.LowerLevel));
                 Cursor.Lines3DAddLine(line);
             }
-            else FormCursor = Cursors.No;
+            else FormCursor = System.Windows.Forms.Cursors.No;
         }
 
         protected override void OnCurrentObjectChanged()
@@ -287,7 +286,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if (wallDirection == null || !wallDirection.NearEqual(newDir))
                     wallDirection = newDir;
             }
-            UpdateAllViews(ViewUpdateReason.ShowingToolBaseScreenLinesDirect);
+            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
         }
 
         private void DoExtendWall()
@@ -296,7 +295,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (wallPoint2 == null)
                 return;
 
-            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.External);
+            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
 
             try
             {
@@ -347,11 +346,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 BaseWall foundWall = document.FindBaseObjectByGuid(interWall.WallGuid) as BaseWall;
                 // Walls meeting the chosen wall inside its length are skipped; only those at the
                 // moving end are kept.
-                if(foundWall != null && interWall.Location != IntersectionLocation.Inside)
+                if(foundWall != null && interWall.Location != IntersectionLocation.Between)
                 {
-                    if (startP1 && interWall.Location == IntersectionLocation.PointP1)
+                    if (startP1 && interWall.Location == IntersectionLocation.Beginning)
                         allWalls.Add(foundWall);
-                    if (!startP1 && interWall.Location == IntersectionLocation.PointP2)
+                    if (!startP1 && interWall.Location == IntersectionLocation.End)
                         allWalls.Add(foundWall);
                 }
             }
@@ -359,7 +358,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void HighlightWalls(bool state)
         {
-            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.External);
+            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
             try
             {
                 foreach (BaseWall baseWall in allWalls)
@@ -384,7 +383,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void UpdateCursor()
         {
-            UpdateAllViews(ViewUpdateReason.ShowingToolCursor);
+            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             if (wall == null)
             {
                 // Without a chosen wall the plain picking cursor is used.

@@ -4,7 +4,6 @@ using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Base;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.Collections;
@@ -62,7 +61,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             FacadeWall wall = null;
             // Model space views are disabled during insertion and re-enabled in the finally block
             // only if this call disabled them, so an outer caller's disabled state is left alone.
-            bool modelSpaceHidden = document.DisableAllViewMans(ViewManEnableToggleFlags.ModelSpace);
+            bool modelSpaceHidden = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
             try
             {
                 double z = StartPoint.z;
@@ -120,10 +119,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // and put back so its display matches the new geometry.
                 if (numericRefinish)
                 {
-                    document.Insert(wall, foil, Document.UndoMode.NoUndo);
+                    document.Insert(wall, foil, Document.UndoMode.None);
 
                     BaseObjectCollList sj = new BaseObjectCollList();
-                    Torvolio.CaltaRa.Elements.Wall.WallIntersector.AddOneWall(wall, this.foil, IntersectionMode.Fillet, true, false, sj);
+                    Torvolio.CaltaRa.Elements.Wall.WallIntersector.AddOneWall(wall, this.foil, IntersectionMode.Always, true, false, sj);
                     foreach (IBaseObject o in sj)
                     {
                         BaseWall w = (BaseWall)o;
@@ -151,7 +150,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if (wall != null && this.document.FindBaseObjectByGuid(wall.ObjectGuid) != null)
                 {
                     document.DocUndoManager.RemoveOneEntry();
-                    document.Remove(wall, Document.UndoMode.NoUndo);
+                    document.Remove(wall, Document.UndoMode.None);
                     // In sequenced two-point input the failed end point becomes the new start, so
                     // the user continues from the point just picked instead of restarting.
                     if (theCursorType == CursorType.TwoPointsSequenced)
@@ -214,7 +213,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 wallProps = new BaseWallProperties(typeof(FacadeWall), 9, true);
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Defaults, wallProps)];
+                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, wallProps)];
                 wallProps.ReadDefaults(e);
             }
             if (wallProps.Materials.Count == 0)
@@ -227,7 +226,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 layoutProps = new BaseLayoutProperties(typeof(FacadeWall), 9, true);
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Defaults, layoutProps)];
+                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, layoutProps)];
                 layoutProps.ReadDefaults(e);
             }
             layoutProps.Materials.InstantiateVisuMaterials(true);

@@ -8,7 +8,6 @@ using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Util;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
@@ -27,7 +26,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		protected Poly2 w2Edges = new Poly2();
 		protected BaseObjectCollList allWalls = new BaseObjectCollList();
 
-		public IntersectWallTool(Document doc, BFoil foil, string undoText) : base(doc, foil, undoText, ChooseType.Both)
+		public IntersectWallTool(Document doc, BFoil foil, string undoText) : base(doc, foil, undoText, ChooseType.Wall)
 		{
 			exclusivityMode = Tool.ExclusiveMode.Exclusive;
 		}
@@ -44,7 +43,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
-			if (base.TransferPoint(point) == Tool.Result.Continue && CurrentWall != null)
+			if (base.TransferPoint(point) == Tool.Result.GoOn && CurrentWall != null)
 			{
 				if (CurrentWall.HasFixedIntersection())
 				{
@@ -54,9 +53,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					// The comparisons are strict, so a click exactly halfway leaves the location
 					// at None. The click then goes on to normal wall selection instead of removal.
 					if (w1Dist < w2Dist && CurrentWall.HasFixedIntersection(true))
-						location = IntersectionLocation.w1_w2;
+						location = IntersectionLocation.Between;
 					else if (w2Dist < w1Dist && CurrentWall.HasFixedIntersection(false))
-						location = IntersectionLocation.w2_w1;
+						location = IntersectionLocation.Between;
 					if (location != IntersectionLocation.None)
 					{
 						if (MessageBox.Show(ResourceHelper.GetString("msgRemoveFixedIntersection"), ResourceHelper.GetString("strWallFixedIntersection"),
@@ -69,7 +68,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 							{
 								// The undo snapshot of both walls is taken before anything is
 								// changed, so undo restores the state from before the disconnect.
-								document.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, ResourceHelper.GetString("strFixedIntersectionRemoved"), null, false);
+								document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, ResourceHelper.GetString("strFixedIntersectionRemoved"), null, false);
 								if (connectedWall != null)
 									document.DocUndoManager.AddElement(connectedWall);
 								document.DocUndoManager.AddElement(CurrentWall);
@@ -98,13 +97,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						}
 						// The click is consumed whether the user confirmed or cancelled, so it
 						// never also selects the wall.
-						return Tool.Result.None;
+						return Tool.Result.GoOn;
 					}
 				}
 				if (wall1 == null)
 				{
 					wall1 = CurrentWall;
-					return Tool.Result.None;
+					return Tool.Result.GoOn;
 				}
 				else if (wall2 == null)
 				{
@@ -112,7 +111,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					{
 						MessageBox.Show(ResourceHelper.GetString("msgNoParallelFixedIntersections"), ResourceHelper.GetString("strWallFixedIntersection"),
 							MessageBoxButtons.OK, MessageBoxIcon.Error);
-						return Tool.Result.None;
+						return Tool.Result.GoOn;
 					}
 					wall2 = CurrentWall;
 				}
@@ -122,11 +121,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// While an undo entry is still open, the join is not attempted and Successful is
 				// returned; wall1 and wall2 stay selected for the next call.
 				if (document.DocUndoManager.CurrentEntry != null)
-					return Tool.Result.Successful;
+					return Tool.Result.Done;
 				bool enableViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.Undoable);
 				try
 				{
-					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, ResourceHelper.GetString("strFixedIntersectionInserted"), null, false);
+					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, ResourceHelper.GetString("strFixedIntersectionInserted"), null, false);
 					document.DocUndoManager.AddElement(wall1);
 					document.DocUndoManager.AddElement(wall2);
 					document.DocUndoManager.CloseEntry();
@@ -149,9 +148,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						IntersectionLocation w2loc = WallIntersector.GetIntersectionLocationW1W2(wall2, wall1, false);
 						// The bool argument picks the wall's beginning when true, as the choice of
 						// FixedIntersectedWallBeginning below shows.
-						if (wall1.HasFixedIntersection(w1loc == IntersectionLocation.w1_w2))
+						if (wall1.HasFixedIntersection(w1loc == IntersectionLocation.Between))
 						{
-							BaseWall oldWall = (w1loc == IntersectionLocation.w1_w2) ? wall1.FixedIntersectedWallBeginning : wall1.FixedIntersectedWallEnd;
+							BaseWall oldWall = (w1loc == IntersectionLocation.Between) ? wall1.FixedIntersectedWallBeginning : wall1.FixedIntersectedWallEnd;
 							wall1.DisconnectFixedIntersection(w1loc);
 							// Reset is followed by copying the preview outline in again, so
 							// dropping the old connection does not discard the adjusted edges.
@@ -161,9 +160,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 							// oldConnectedWalls.
 							wall1.TopViewEdges.CopyValuesFrom(w1Edges);
 						}
-						if (wall2.HasFixedIntersection(w2loc == IntersectionLocation.w1_w2))
+						if (wall2.HasFixedIntersection(w2loc == IntersectionLocation.Between))
 						{
-							BaseWall oldWall = (w2loc == IntersectionLocation.w1_w2) ? wall2.FixedIntersectedWallBeginning : wall2.FixedIntersectedWallEnd;
+							BaseWall oldWall = (w2loc == IntersectionLocation.Between) ? wall2.FixedIntersectedWallBeginning : wall2.FixedIntersectedWallEnd;
 							wall2.DisconnectFixedIntersection(w2loc);
 							wall2.Reset();
 							oldConnectedWalls.Add(oldWall);
@@ -195,7 +194,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						document.EnableAllViewMans(true);
 				}
 			}
-			return Tool.Result.None;
+			return Tool.Result.GoOn;
 		}
 
 		public override void SetStatusbarText()
@@ -244,7 +243,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			{
 				switch (undoRedoData.UndoRedoEntry.TheType)
 				{
-					case UndoManager.UndoType.Modify:
+					case UndoManager.UndoType.Changed:
 						BaseWall orgWall = myOrgObjStackEnumerator.Current as BaseWall;
 						BaseWall clnWall = myCloneObjStackEnumerator.Current as BaseWall;
 						if (orgWall != null && clnWall != null)
@@ -263,7 +262,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						}
 						break;
 					// Undoing an add removes the wall, so it no longer has edges shown.
-					case UndoManager.UndoType.Add:
+					case UndoManager.UndoType.Inserted:
 						BaseWall wll1 = myOrgObjStackEnumerator.Current as BaseWall;
 						if (wll1 != null)
 						{
@@ -275,7 +274,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 							}
 						}
 						break;
-					case UndoManager.UndoType.Delete:
+					case UndoManager.UndoType.Deleted:
 						BaseWall wll2 = myOrgObjStackEnumerator.Current as BaseWall;
 						// The IndexOf check keeps a restored wall from being listed twice.
 						if (wll2 != null && allWalls.IndexOf(wll2) < 0)
@@ -401,8 +400,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 								Vector2 dir = new Vector2(wall2.Direction);
 								// Only non-direct hits are used here, and both end edges of wall1
 								// must be hit by the same side edge of wall2.
-								if (int11.Hit && int11.Type != Intersection2.LineIntersectionType.direct &&
-									int21.Hit && int21.Type != Intersection2.LineIntersectionType.direct)
+								if (int11.Hit && int11.Type != Intersection2.LineIntersectionType.Intersection &&
+									int21.Hit && int21.Type != Intersection2.LineIntersectionType.Intersection)
 								{
 									Vector2 intPoint;
 									// The hit nearer to the middle of wall2 is used, which limits
@@ -426,8 +425,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 										w2Edges[2] = w2Edges[2].AddedToPoint(d2, dir);
 									}
 								}
-								else if (int12.Hit && int12.Type != Intersection2.LineIntersectionType.direct &&
-									int22.Hit && int22.Type != Intersection2.LineIntersectionType.direct)
+								else if (int12.Hit && int12.Type != Intersection2.LineIntersectionType.Intersection &&
+									int22.Hit && int22.Type != Intersection2.LineIntersectionType.Intersection)
 								{
 									Vector2 intPoint;
 									if (w2p1.MidPoint(w2p2).GetDistanceTo(int12.IntersectionPoint) < w2p1.MidPoint(w2p2).GetDistanceTo(int22.IntersectionPoint))
@@ -494,7 +493,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				return;
 			// Only walls visible in the current and lower levels on this foil are collected. A
 			// null result leaves the list empty.
-			BaseObjectCollList myColl = myEnv.GetObjects(ObjectSearchScope.VisibleObjectsInCurrentAndUnderneathLevels, foil, typeof(BaseWall));
+			BaseObjectCollList myColl = myEnv.GetObjects(ObjectSearchScope.CurrentStory, foil, typeof(BaseWall));
 			if (myColl != null)
 				allWalls.AddRange(myColl);
 		}

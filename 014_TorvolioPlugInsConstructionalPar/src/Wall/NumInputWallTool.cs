@@ -6,16 +6,12 @@ using Torvolio.CyCore.Cursors;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Command;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa;
 using Torvolio.CyCore.UndoRedo;
 using Torvolio.PlugIns.ConstructionalParts.Wall;
-using Torvolio.CyCore.Tools.Options;
 using Torvolio.CaltaRa.Collections;
-using Torvolio.CyCore.Gizmos;
-using Torvolio.CyCore.Option;
 using Torvolio.CyCore.Collections;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Wall
@@ -47,7 +43,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             m_CurrentWall = m_OwnerTool.Walls[0];
             // Centre is the default; the owner's Left or Right input mode switches the measured
             // side to that face.
-            m_WallSide = Torvolio.CaltaRa.Elements.WallSideNumInput.Center;
+            m_WallSide = Torvolio.CaltaRa.Elements.WallSideNumInput.Axis;
             if (m_OwnerTool.Mode == WallTool.InputMode.Left)
                 m_WallSide = Torvolio.CaltaRa.Elements.WallSideNumInput.Left;
             if (m_OwnerTool.Mode == WallTool.InputMode.Right)
@@ -107,7 +103,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // The wall must leave the intersections before it is added again, otherwise its
                 // joins keep the old end geometry.
                 WallIntersector.RemoveOneWallEx(m_CurrentWall, m_CurrentWall.Foil, m_CurrentWall.ParentStory, false, list);
-                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.SingleIntersection, false, false, list);
+                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.Always, false, false, list);
 
                 //Recreates all walls
                 for (int i = 0; i < m_OwnerTool.Walls.Count; i++)
@@ -144,7 +140,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // chosen face and rebuild the centre line half a thickness away from it.
                 switch (wall_side)
                 {
-                    case Torvolio.CaltaRa.Elements.WallSideNumInput.Center:
+                    case Torvolio.CaltaRa.Elements.WallSideNumInput.Axis:
                         Vector2 v = new Vector2(m_CurrentWall.CenterLine.p2);
                         v2d = startPoint.AddedToPoint(start_length, direction);
                         move_diff = new Vector3(v2d.Subtracted(v));
@@ -198,7 +194,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // Reset runs between removal and re-adding, so the wall is intersected again with
                 // its new centre line.
                 m_CurrentWall.Reset();
-                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.SingleIntersection, false, false, list);
+                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.Always, false, false, list);
 
                 //Recreates all walls
                 for (int i = 0; i < m_OwnerTool.Walls.Count; i++)
@@ -237,7 +233,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 {
                     switch (m_WallSide)
                     {
-                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Center:
+                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Axis:
                             firstW.CenterLine.p1.CopyValuesFrom(lastW.CenterLine.p2);
                             break;
                         case Torvolio.CaltaRa.Elements.WallSideNumInput.Left:
@@ -272,7 +268,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 {
                     switch (m_WallSide)
                     {
-                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Center:
+                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Axis:
                             lastW.CenterLine.p2.CopyValuesFrom(firstW.CenterLine.p1);
                             break;
                         case Torvolio.CaltaRa.Elements.WallSideNumInput.Left:
@@ -307,7 +303,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 //Removes wall from intersections and inserts them again
                 BaseObjectCollList list = new BaseObjectCollList();
                 WallIntersector.RemoveOneWallEx(currentWall, currentWall.Foil, currentWall.ParentStory, false, list);
-                WallIntersector.AddOneWall(currentWall, currentWall.Foil, IntersectionMode.SingleIntersection, false, false, list);
+                WallIntersector.AddOneWall(currentWall, currentWall.Foil, IntersectionMode.Always, false, false, list);
 
                 // The list is reused to rotate the chain so the wall that was just joined sits at
                 // the other end. For example, walls A B C with A current become B C A with index
@@ -431,7 +427,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
                     // The walls are removed directly, without undo, then reset and inserted under
                     // this tool's undo text. This makes the whole chain a single undo step.
-                    document.Remove(list, Torvolio.CyCore.Document.UndoMode.DirectExecute);
+                    document.Remove(list, Torvolio.CyCore.Document.UndoMode.None);
 
                     foreach (IBaseObject obj in list)
                         ((Torvolio.CaltaRa.Elements.BaseWall)obj).Reset();
@@ -448,7 +444,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         protected override Result TransferPoint(Vector3 point)
         {
             base.TransferPoint(point);
-            return Result.TransferPointProcessed;
+            return Result.GoOn;
         }
         public override void OnActivate()
         {

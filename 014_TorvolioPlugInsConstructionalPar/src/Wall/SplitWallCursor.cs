@@ -5,9 +5,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
-using Torvolio.CyCore.Tools.Options;
-using Torvolio.CyCore.Gizmos;
-using Torvolio.CyCore.Option;
 using Torvolio.CyVisu;
 using Torvolio.CyVisu.Public;
 

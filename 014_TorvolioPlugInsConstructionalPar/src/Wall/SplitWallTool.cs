@@ -9,10 +9,7 @@ using Torvolio.CyMath.Geo2D;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CyCore.Option;
-using Torvolio.CaltaRa.Elements.Slab;
 using System.Windows.Forms;
-using Torvolio.CaltaRa.Command;
 using Torvolio.CaltaRa.Elements.Wall;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Wall
@@ -28,30 +25,30 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public SplitWallTool(Document doc, BFoil foil, string undoText)
             : base(doc, foil, undoText, ChooseWallTool.ChooseType.Wall)
         {
-            exclusivityMode = ExclusiveMode.ConstraintsAndSnap;
+            exclusivityMode = ExclusiveMode.Nestable;
             cursor = new SplitWallCursor(this);
         }
         protected override Result TransferPoint(Vector3 point)
         {
             // A pick with no wall under the cursor is consumed without any change.
             if (CurrentWall == null)
-                return Result.TransferPointProcessed;
+                return Result.GoOn;
 
             // An undo entry that is already open refuses the split, because the split opens
             // entries of its own.
             if (document.DocUndoManager.CurrentEntry != null)
-                return Result.TransferPointError;
+                return Result.GoOn;
 
             // Walls with fixed intersections are not split; the cursor shows "No" over them.
             if (CurrentWall.HasFixedIntersection())
-                return Result.TransferPointProcessed;
+                return Result.GoOn;
 
             Vector3 perPoint = CurrentWall.CenterLine.PerpendicularPoint(point);
             // A split point at either end would give a zero-length wall, so such picks are
             // ignored.
             if (Util.NearZero(CurrentWall.CenterLine.p1.GetDistanceTo(perPoint))
             || Util.NearZero(CurrentWall.CenterLine.p2.GetDistanceTo(perPoint)))
-                return Result.TransferPointProcessed;
+                return Result.GoOn;
 
             bool oldEnableUndoMode = document.DisableAllViewMans(ViewManEnableToggleFlags.Interim);
             bool clip_state = AECManager.DisableClipping();
@@ -64,13 +61,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     children.Add((IAECElement)((ICloneable)child).Clone());
                 #region Delete current wall
                 // Removal is an enclosed entry, and the insertions form a standard entry.
-                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Enclosed, ResourceHelper.GetString("strSplitWallUndo01"), null, false);
+                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, ResourceHelper.GetString("strSplitWallUndo01"), null, false);
                 CurrentWall.TransparentVisualization = false;
-                document.Remove(CurrentWall, CyCore.Document.UndoMode.Undo);
+                document.Remove(CurrentWall, CyCore.Document.UndoMode.CreateItem);
                 document.DocUndoManager.CloseEntry();
                 #endregion
                 #region Create new walls
-                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Standard, ResourceHelper.GetString("strSplitWallUndo02"), null, false);
+                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, ResourceHelper.GetString("strSplitWallUndo02"), null, false);
                 //First wall
                 BaseWall newWall = (BaseWall)CurrentWall.Clone();
                 newWall.CenterLine.p2.CopyValuesFrom(perPoint);
@@ -83,8 +80,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 lastWall.CenterLine.p1.CopyValuesFrom(perPoint);
                 lastWall.Transformation.Reset();
                 lastWall.Transformation.MoveTo(lastWall.CenterLine.p1);
-                document.Insert(newWall, foil, CyCore.Document.UndoMode.Undo);
-                document.Insert(lastWall, foil, CyCore.Document.UndoMode.Undo);
+                document.Insert(newWall, foil, CyCore.Document.UndoMode.CreateItem);
+                document.Insert(lastWall, foil, CyCore.Document.UndoMode.CreateItem);
                 //Move child elements like doors and windows to new walls
                 foreach (IAECElement child in children)
                 {
@@ -96,7 +93,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         newWall.AddChildElement(childElem, false);
                     else
                         lastWall.AddChildElement(childElem, false);
-                    document.Insert(childElem, foil, CyCore.Document.UndoMode.Undo);
+                    document.Insert(childElem, foil, CyCore.Document.UndoMode.CreateItem);
                 }
                 document.DocUndoManager.CloseEntry();
                 #endregion
@@ -121,13 +118,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // The chosen wall no longer exists, so the selection is cleared.
             currentObject = null;
             CurrentWall = null;
-            this.UpdateAllViews(CyCore.ViewUpdateReason.GeometryUpdate);
-            return Result.TransferPointProcessed;
+            this.UpdateAllViews(CyCore.ViewUpdateReason.InvalidateView);
+            return Result.GoOn;
         }
         protected override void CreateCursorLines3D(IViewMapGeo viewMap)
         {
             base.CreateCursorLines3D(viewMap);
-            FormCursor = Cursors.Default;
+            FormCursor = System.Windows.Forms.Cursors.Default;
             if (CurrentWall == null)
             {
                 cursor.Lines3DClear();
@@ -135,7 +132,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             }
 
             if (CurrentWall.HasFixedIntersection())
-                FormCursor = Cursors.No;
+                FormCursor = System.Windows.Forms.Cursors.No;
 
             // The cursor line is three wall thicknesses long on each side. For example, a
             // thickness of 0.24 gives 0.72.

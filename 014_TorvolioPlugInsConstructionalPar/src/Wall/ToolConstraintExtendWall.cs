@@ -1,5 +1,4 @@
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Option;
 using Torvolio.CyMath;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Wall

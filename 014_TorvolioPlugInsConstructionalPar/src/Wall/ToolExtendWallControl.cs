@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall {
                 // so a failed finish leaves the tool active.
                 Tool.Result result = ExtendTool.Finish(false);
                 ToolStack toolStack = ParentTool.Document.ToolStack;
-                if (toolStack != null && result != Tool.Result.Failed) {
+                if (toolStack != null && result != Tool.Result.GoOn) {
                     toolStack.Pop(result);
                 }
             }
@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall {
             resources.ApplyResources(lblLength, "lblLength");
             lblLength.Name = "lblLength";
             edtLength.BackColor = Color.Transparent;
-            edtLength.LabelVisibility = LabelVisibility.None;
+            edtLength.LabelVisibility = LabelVisibility.Never;
             resources.ApplyResources(edtLength, "edtLength");
             edtLength.Name = "edtLength";
             edtLength.ValueType = NumericValueType.Length;

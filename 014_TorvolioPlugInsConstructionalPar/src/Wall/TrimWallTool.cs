@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public TrimWallTool(Document doc, BFoil foil, string undoText)
           : base(doc, foil, undoText, ChooseWallTool.ChooseType.Wall)
         {
-            exclusivityMode = Tool.ExclusiveMode.ExclusivePrim;
+            exclusivityMode = Tool.ExclusiveMode.Exclusive;
             // The cast is safe even when the top entry is another constraint type; only a
             // choose-object constraint is removed.
             if((ToolConstraintStack.Peek() as ToolConstraintChooseObject) != null) ToolConstraintStack.Pop();
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public override void OnDeactivate(Tool.Result result)
         {
             base.OnDeactivate(result);
-            this.UpdateAllViews(ViewUpdateReason.NONE);
+            this.UpdateAllViews(ViewUpdateReason.None);
             // The trim wall is taken out of the view manager and put back in, so the change to its
             // transparency reaches every view.
             if(this.wallToTrim != null)
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 Tool.Result result = base.TransferPoint(point);
                 // A wall is taken only when the chooser reports that it has finished. Either way
                 // the tool carries on.
-                if(result == Tool.Result.CHOOSE_FINISH)
+                if(result == Tool.Result.Object)
                 {
                     if(CurrentWall != null)
                     {
@@ -127,12 +127,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         UpdateCursor();
                     }
                 }
-                return Tool.Result.CONTINUE;
+                return Tool.Result.GoOn;
             }
             // Once the trim wall has been picked, a click is refused while the undo manager still
             // has an open entry. Refusing here keeps this change from being folded into an entry
             // that is already open.
-            if(document.DocUndoManager.CurrentEntry != null) return Tool.Result.ABORT;
+            if(document.DocUndoManager.CurrentEntry != null) return Tool.Result.Abort;
             if(trimmingWall != null)
             {
                 // Only this wall's fixed intersection is checked on click. Finding one clears the
@@ -140,12 +140,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if(wallToTrim.HasFixedIntersection(trimmingWall))
                 {
                     trimmingWall = null;
-                    return Tool.Result.CONTINUE;
+                    return Tool.Result.GoOn;
                 }
                 // The undo entry records the wall before any geometry is touched, so that undo
                 // restores the old centre line and length. The entry is closed even if the lines
                 // turn out not to intersect, in which case nothing changes.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.CHANGE, wallToTrim.GetTypeName(TypeNameCase.ALLWAYS_LOWER));
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, wallToTrim.GetTypeName(TypeNameCase.ALLWAYS_LOWER));
                 document.DocUndoManager.AddElement(wallToTrim);
                 document.DocUndoManager.CloseEntry();
                 Line2 line2 = new Line2(wallToTrim.CenterLine);
@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     // View managers are turned off during the edit so the views do not redraw a
                     // half-moved wall. They are turned back on in the finally block, but only if
                     // this call was the one that turned them off.
-                    bool viewManEnableToggle = document.DisableAllViewMans(ViewManEnableToggleFlags.ALL);
+                    bool viewManEnableToggle = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
                     try
                     {
                         Vector2 checker = new Vector2(wallToTrim.CenterLine.p1);
@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     }
                     catch(Exception ex)
                     {
-                        Logging.Log(this, "TransferPoint", ex.Message, LoggingType.ERROR);
+                        Logging.Log(this, "TransferPoint", ex.Message, LoggingType.Error);
                     }
                     finally
                     {
@@ -204,7 +204,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 }
             }
 
-            return Tool.Result.CONTINUE;
+            return Tool.Result.GoOn;
            }
 
         /// <summary>
@@ -218,7 +218,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             base.CreateCursorLines3D(viewMap);
             TrimWallCursor trimWallCursor = this.Cursor as TrimWallCursor;
             if(trimWallCursor == null) return;
-            this.FormCursor = Cursors.Default;
+            this.FormCursor = System.Windows.Forms.Cursors.Default;
             trimWallCursor.Lines3DClear();
             // The trim wall is chosen but nothing is hovered, so only its outline is shown.
             if(wallToTrim != null && CurrentWall == null)
@@ -253,7 +253,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // even though a click would still go through the other direction's check.
             if(wallToTrim.HasFixedIntersection(trimmingWall) || trimmingWall.HasFixedIntersection(wallToTrim))
             {
-                this.FormCursor = Cursors.No;
+                this.FormCursor = System.Windows.Forms.Cursors.No;
                 return;
             }
             trimWallCursor.Lines3DAddLine(new Line3(trimmingWall.TopViewEdges[0].x, trimmingWall.TopViewEdges[0].y, trimmingWall.UpperLevel, trimmingWall.TopViewEdges[1].x, trimmingWall.TopViewEdges[1].y, trimmingWall.UpperLevel));
@@ -332,7 +332,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if(wallToTrim.Direction.NearEqual(trimmingWall.Direction) || wallToTrim.Direction.NearEqual(trimmingWall.Direction.Inverted()))
                 {
                     trimWallCursor.Lines3DClear();
-                    this.FormCursor = Cursors.No;
+                    this.FormCursor = System.Windows.Forms.Cursors.No;
                     trimmingWall = null;
                     trimWallCursor.Lines3DAddLine(new Line3(wallToTrim.TopViewEdges[0].x, wallToTrim.TopViewEdges[0].y, wallToTrim.UpperLevel, wallToTrim.TopViewEdges[1].x, wallToTrim.TopViewEdges[1].y, wallToTrim.UpperLevel));
                     trimWallCursor.Lines3DAddLine(new Line3(wallToTrim.TopViewEdges[1].x, wallToTrim.TopViewEdges[1].y, wallToTrim.UpperLevel, wallToTrim.TopViewEdges[2].x, wallToTrim.TopViewEdges[2].y, wallToTrim.UpperLevel));
@@ -365,7 +365,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         /// </summary>
         private void UpdateCursor()
         {
-            this.UpdateAllViews(ViewUpdateReason.NONE);
+            this.UpdateAllViews(ViewUpdateReason.None);
 
             if(wallToTrim == null)
             {
@@ -375,7 +375,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 cursor = new TrimWallCursor(this);
             }
-            this.UpdateAllViews(ViewUpdateReason.END_RECALC);
+            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
         }
     }
 }

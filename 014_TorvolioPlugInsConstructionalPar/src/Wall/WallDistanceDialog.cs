@@ -17,7 +17,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         /// typing and again once the value is done.
         /// </summary>
         public WallDistanceDialog()
-          : base(DialogCreateFlags.dcfSimple)
+          : base(DialogCreateFlags.None)
         {
             this.InitializeComponent();
             this.initiallyFocusedControl = (Control)this.edtDistance;
@@ -37,10 +37,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // This guard stops recursion. Setting edtDistance.Value raises its change events,
             // which call back into this method.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.Ok;
+                return UpdateDialogDataResult.DataValidated;
             WallToolData data = this.Data as WallToolData;
             if (data == null)
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataInvalid;
             this.updatingDialogData = true;
             UpdateDialogDataResult dialogDataResult;
             // A true value copies the editor value into the data. A false value shows the data's
@@ -48,12 +48,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (updateDialogData)
             {
                 data.ParallelDistance = this.edtDistance.Value;
-                dialogDataResult = UpdateDialogDataResult.Updated;
+                dialogDataResult = UpdateDialogDataResult.DataValidated;
             }
             else
             {
                 this.edtDistance.Value = data.ParallelDistance;
-                dialogDataResult = UpdateDialogDataResult.Reflected;
+                dialogDataResult = UpdateDialogDataResult.NoOperation;
             }
             this.updatingDialogData = false;
             return dialogDataResult;
@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             componentResourceManager.ApplyResources((object)this.edtDistance, "edtDistance");
             this.edtDistance.Name = "edtDistance";
             this.edtDistance.Value = 1.0;
-            this.edtDistance.ValueType = NumericValueType.Decimal;
+            this.edtDistance.ValueType = NumericValueType.Common;
             componentResourceManager.ApplyResources((object)this.lblDistance, "lblDistance");
             this.lblDistance.Name = "lblDistance";
             componentResourceManager.ApplyResources((object)this, "$this");

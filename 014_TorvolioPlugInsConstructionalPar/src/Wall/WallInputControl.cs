@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// produced.
 				base.ParentTool.CurrentTransferPoint.z = base.ParentTool.CurrentPoint.z;
 				base.ParentTool.TransferPoint();
-				base.ParentTool.UpdateAllViews(ViewUpdateReason.PluginPaint);
+				base.ParentTool.UpdateAllViews(ViewUpdateReason.InvalidateView);
 			}
 			// The host form is closed even when no point could be computed.
 			Form form = base.ParentForm;
@@ -229,7 +229,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						{
 							vector2 = new Vector2(viewMap2D.ViewMan2D.WCtoViewManC(wallTool.PreviousPoint));
 						}
-						Geo2D.Line2 line = new Geo2D.Line2(vector2, vector4);
+						CyMath.Geo2D.Line2 line = new CyMath.Geo2D.Line2(vector2, vector4);
 						if (wallTool.InputDirection != null)
 						{
 							wallTool.InputDirection.CopyValuesFrom(line.p2.SubtractNormalized(line.p1));
@@ -262,14 +262,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						base.ParentTool.LastTransferPoint.CopyValuesFrom(vector);
 					}
 				}
-				base.ParentTool.UpdateAllViews(ViewUpdateReason.PluginPaint);
-				base.ParentTool.UpdateAllViews(ViewUpdateReason.MoveLast3DPointCalculations);
+				base.ParentTool.UpdateAllViews(ViewUpdateReason.InvalidateView);
+				base.ParentTool.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
 			}
 		}
 
 		private void OnMouseEnterControl(object sender, EventArgs e)
 		{
-			base.ParentTool.UpdateAllViews(ViewUpdateReason.MoveLast3DPointCalculations);
+			base.ParentTool.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
 		}
 
 		private void btnFocus_Click(object sender, EventArgs e)
@@ -391,17 +391,17 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			componentResourceManager.ApplyResources(this.label1, "label1");
 			this.label1.Name = "label1";
 			this.numAngle.BackColor = Color.Transparent;
-			this.numAngle.LabelVisibility = LabelVisibility.Invisible;
+			this.numAngle.LabelVisibility = LabelVisibility.Never;
 			componentResourceManager.ApplyResources(this.numAngle, "numAngle");
 			this.numAngle.MaxValue = 6.2831853071795862;
 			this.numAngle.MinValue = -6.2831853071795862;
 			this.numAngle.Name = "numAngle";
 			this.numAngle.Value = 6.2831853071795862;
-			this.numAngle.ValueType = NumericValueType.Double;
+			this.numAngle.ValueType = NumericValueType.Common;
 			this.numAngle.ValueChanging += new EventHandler(this.numAngle_ValueChanging);
 			this.numAngle.ValueChanged += new EventHandler(this.numAngle_ValueChanged);
 			this.numDistance.BackColor = Color.Transparent;
-			this.numDistance.LabelVisibility = LabelVisibility.Invisible;
+			this.numDistance.LabelVisibility = LabelVisibility.Never;
 			componentResourceManager.ApplyResources(this.numDistance, "numDistance");
 			this.numDistance.Name = "numDistance";
 			this.numDistance.ValueType = NumericValueType.Length;

@@ -4,20 +4,12 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Openings;
-using Torvolio.CaltaRa.Elements.GraphicFeedback;
 using Torvolio.CaltaRa.Elements.Roof;
 using Torvolio.CyCore;
-using Torvolio.CyCore.XML;
-using Torvolio.CaltaRa.Solid;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Connections;
-using Torvolio.MelvaTix;
 using Torvolio.CyMath;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Drawing;
-using Torvolio.CyMath.FieldSimulation;
-using Torvolio.CyRoof.Elements.CustomElements;
-using Torvolio.CyRoof.Solid;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.PrilaZo;
 
@@ -74,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		private bool isInnerWall;
 		private int selMat;
 
-		private Layer.BaseLayoutProperties layout;
+		private CaltaRa.Elements.Layer.BaseLayoutProperties layout;
 
 		private System.Windows.Forms.CheckBox chkPositionText;
 		private System.Windows.Forms.Label lblPosTextValue;
@@ -121,7 +113,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// keep the properties object alive or call it after the page is gone.
 			BaseWallProperties wp = this.Data as BaseWallProperties;
 			if (this.layout != null && wp != null)
-				layout.ThicknessChanged -= new Layer.ThicknessChangedFunc(wp.OnThicknessChanged);
+				layout.ThicknessChanged -= new CaltaRa.Elements.Layer.ThicknessChangedFunc(wp.OnThicknessChanged);
 		}
 
 		public override void PostInitialize()
@@ -195,7 +187,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// Subscribed here and removed in Dispose. Both sides build the delegate from the same
 			// data object and method, so the removal matches.
 			if (this.layout != null)
-				this.layout.ThicknessChanged += new Layer.ThicknessChangedFunc(dialogData.OnThicknessChanged);
+				this.layout.ThicknessChanged += new CaltaRa.Elements.Layer.ThicknessChangedFunc(dialogData.OnThicknessChanged);
 			
 			base.OnInitDialogPage(sender, e);
 		}
@@ -216,11 +208,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// This guard stops re-entry: setting control values below raises change events that
 			// would call back into this method.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.Succeeded;
+				return UpdateDialogDataResult.DataValidated;
 
 			BaseWallProperties dialogData = this.Data as BaseWallProperties;
 			if (dialogData == null)
-				return UpdateDialogDataResult.Failed;
+				return UpdateDialogDataResult.DataInvalid;
 
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -281,7 +273,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						this.layout.AdjustLayout(dialogData.Thickness);
 					}
 
-					result = UpdateDialogDataResult.WritePropertiesWarning;
+					result = UpdateDialogDataResult.DataInvalid;
 				}
 				else
 				{
@@ -330,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					prvRevealLine.LineProperties.CopyValuesFrom(dialogData.RevealLineProps);
 					prvRevealLine.Invalidate();
 
-					result = UpdateDialogDataResult.ValidDataWarning;
+					result = UpdateDialogDataResult.DataValidated;
 				}
 				
 				// Runs on both read and write, so the centre line shift always follows the
@@ -358,12 +350,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		/// Returns the first layout properties object among the dialog data objects, or null if
 		/// there is none.
 		/// </summary>
-		private Layer.BaseLayoutProperties GetLayout()
+		private CaltaRa.Elements.Layer.BaseLayoutProperties GetLayout()
 		{
-			Layer.BaseLayoutProperties layout = null;
+			CaltaRa.Elements.Layer.BaseLayoutProperties layout = null;
 			foreach(var obj in this.Data.DialogDataObjects)
 			{
-				layout = obj as Layer.BaseLayoutProperties;
+				layout = obj as CaltaRa.Elements.Layer.BaseLayoutProperties;
 				if (layout != null)
 					break;
 			}
@@ -381,9 +373,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			for (int i = 0; i < 5; i++)
 				cboWallType.Items.Add(BaseWallProperties.GetTypeDescription(i));
 
-			if (props.Parent == null || props.WallType == WallType.Corner || props.WallType == WallType.Skew)
+			if (props.Parent == null || props.WallType == WallType.Outer || props.WallType == WallType.Outer)
 				cboWallType.Enabled = false;
-			if (props.WallType >= 0 && props.WallType <= WallType.DoubleInclined)
+			if (props.WallType >= 0 && props.WallType <= WallType.Outer)
 				cboWallType.SelectedIndex = (int)props.WallType;
 		}
 
@@ -437,8 +429,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		/// </summary>
 		private void aecMaterialSelector_MaterialChanged(object sender, EventArgs e)
 		{
-			if ((aecMaterialSelector.Material.MaterialFlags & MaterialFlags.Edited) != MaterialFlags.Edited)
-				aecMaterialSelector.Material.MaterialFlags |= MaterialFlags.Edited;
+			if ((aecMaterialSelector.Material.MaterialFlags & MaterialFlags.None) != MaterialFlags.None)
+				aecMaterialSelector.Material.MaterialFlags |= MaterialFlags.None;
 			base.OnVisualSubParamChanged(sender, e);
 		}
 
@@ -488,13 +480,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				return;
 
 			BaseWallProperties wallTypeProps            = (BaseWallProperties)Application.BaseProps.FindBaseProperties(typeof(BaseWall), cboWallType.SelectedIndex, typeof(BaseWallProperties));
-			Layer.BaseLayoutProperties wallTypeProplist = (Layer.BaseLayoutProperties)Application.BaseProps.FindBaseProperties(typeof(BaseWall), cboWallType.SelectedIndex, typeof(Layer.BaseLayoutProperties));
+			CaltaRa.Elements.Layer.BaseLayoutProperties wallTypeProplist = (CaltaRa.Elements.Layer.BaseLayoutProperties)Application.BaseProps.FindBaseProperties(typeof(BaseWall), cboWallType.SelectedIndex, typeof(CaltaRa.Elements.Layer.BaseLayoutProperties));
 
 			if (wallTypeProps == null || wallTypeProplist == null)
 				return;
 
 			props.WallType = wallTypeProps.WallType;
-			if (wallTypeProps.WallType == WallType.DoubleInclined)
+			if (wallTypeProps.WallType == WallType.Outer)
 				props.IntersectionMode = wallTypeProps.IntersectionMode;
 
 			this.layout.CopyValuesFrom(wallTypeProplist);
@@ -552,7 +544,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
 					// Scaling before taking the perpendicular gives the same result as the reverse
 					// order, because both steps are linear.
-					vec.Multiply(centerLineMove);
+					vec.Scale(centerLineMove);
 					vec.Perpendicular();
 
 					// The sign flips when the reference side is opposite the face selected on the

@@ -9,7 +9,6 @@ using Torvolio.CyCore;
 using Torvolio.CyCore.Cursors;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyCore.Enum;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo3D;
 using Torvolio.CyMath.Geo2D;
@@ -105,10 +104,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             this.hm = new WallToolData();
             this.hm.ReadDefaults(new CyDialogDefaultsEventArgs(this.hm, false));
 			this.freezeInput = freezeInput;
-			this.intersectionMode = IntersectionMode.NO_INTERSECTION;
-			this.finishResult = Tool.Result.NORMAL_FINISH;
+			this.intersectionMode = IntersectionMode.Never;
+			this.finishResult = Tool.Result.Done;
 			this.walls = new BaseWallList();
-			this.theWallSide = WallSideNumInput.NULL;
+			this.theWallSide = WallSideNumInput.None;
 			this.theCursorType = WallTool.CursorType.TwoPoints;
 			this.mode = WallTool.InputMode.Axis;
 			this.numericRefinish = false;
@@ -123,7 +122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             disableCoordinateConstruction = freezeInput;
             if (cursorType == CursorType.TwoPointsSequenced || freezeInput)
 			{
-				this.flags |= Tool.ToolFlags.CONTEXT_HELP_ENABLED;
+				this.flags |= Tool.ToolFlags.DoneByEnter;
 				if (!numericRefinish)
 				{
 					if (!parallel)
@@ -140,10 +139,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.hm.ReadDefaults(new CyDialogDefaultsEventArgs(this.hm, false));
 			this.freezeInput = freezeInput;
 			this.CreatePropertiesAndCursor(wallType);
-			this.intersectionMode = IntersectionMode.NO_INTERSECTION;
-			this.finishResult = Tool.Result.NORMAL_FINISH;
+			this.intersectionMode = IntersectionMode.Never;
+			this.finishResult = Tool.Result.Done;
 			this.walls = new BaseWallList();
-			this.theWallSide = WallSideNumInput.NULL;
+			this.theWallSide = WallSideNumInput.None;
 			this.theCursorType = cursorType;
 			this.mode = WallTool.InputMode.Axis;
 			this.numericRefinish = numericRefinish;
@@ -162,7 +161,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // Numeric finishing opens only when the tool ends normally while a chain is still
             // open, meaning a start point has been set. ShowNumInput does nothing if no wall has
             // been placed yet.
-            if (numericRefinish && finishResult == Tool.Result.NORMAL_FINISH && Count == 1)
+            if (numericRefinish && finishResult == Tool.Result.Done && Count == 1)
             {
                 ShowNumInput();
             }
@@ -183,9 +182,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // Half-timbered, lightweight and circular walls take no part in parallel placement,
             // the frozen numeric input or wall creation here; the base result is passed straight
             // back.
-            if (wallProps.WallType == WallType.Half_Timbered ||
-                wallProps.WallType == WallType.Lightweight ||
-                wallProps.WallType == WallType.Circular)
+            if (wallProps.WallType == WallType.LightWeight ||
+                wallProps.WallType == WallType.LightWeight ||
+                wallProps.WallType == WallType.Outer)
 			{
 				return toolResult;
 			}
@@ -244,7 +243,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         if (!CreateAndBindParallel(start))
                         {
                             count = 0;
-                            return Tool.Result.DONT_CARE;
+                            return Tool.Result.GoOn;
                         }
                     }
                     CreateCursor(false);
@@ -270,7 +269,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				Line2 line = new Line2(vector2, vector);
 				this.inputDirection = line.p2.SubtractNormalized(line.p1);
 				point = new Line3(line).PerpendicularPoint(point);
-                ((Tool)this).CreateOptionsControl();
+                this.CreateOptionsControl();
             }
 			// A wall is built from the second point during free input, or from the third point
 			// after the frozen direction step.
@@ -318,7 +317,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// reference line for the next wall.
 				this.inputDirection = null;
 			}
-			return Tool.Result.DONT_CARE;
+			return Tool.Result.GoOn;
 		}
 
         public override void ToggleInputMode()
@@ -330,7 +329,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 mode = InputMode.Axis;
             }
-            this.UpdateAllViews();
+            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
         }
 
         public override void SetStatusbarText()
@@ -411,11 +410,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// A normal finish from the base key handling is swallowed, so keys do not end the
 			// tool. A key that ends the input at Count 0 closes the options window and, when
 			// numeric finishing is on, opens the numeric input.
-			if (result == Tool.Result.NORMAL_FINISH)
+			if (result == Tool.Result.Done)
 			{
-				return Tool.Result.DONT_CARE;
+				return Tool.Result.GoOn;
 			}
-			if (result == Tool.Result.DONT_CARE && Count == 0)
+			if (result == Tool.Result.GoOn && Count == 0)
 			{
 				if (optionsControl != null)
 				{
@@ -446,14 +445,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				{
 					UpdateCurrentFields(viewMap, pt.X, pt.Y);
 					UpdateSnapInfo();
-                    viewMap.UpdateView(ViewUpdateReason.REPAINT_ALL, viewMap);
+                    viewMap.UpdateView(ViewUpdateReason.InvalidateView, viewMap);
                     DrawCursor(vm2d.ViewControl.CreateGraphics(), viewMap, this.CurrentPoint);
 				}
 			}
 			return result;
 		}
 
-		public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenuStrip contextMenu)
+		public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
 		{
 			// Only the right button reaches the base class, for the context menu. Left-button
 			// release never completes input, because points are taken on mouse down.
@@ -461,7 +460,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			{
 				base.OnMouseUp(sender, e, viewMap, contextMenu);
 			}
-			return Tool.Result.DONT_CARE;
+			return Tool.Result.GoOn;
 		}
 
 		public override Tool.Result OnMouseDown(object sender, MouseEventArgs e, IViewMapGeo viewMap)
@@ -515,7 +514,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		protected virtual void CreateWallAndInsert(Vector3 point)
 		{
 			BaseWall baseWall = null;
-			bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.RENDER_VIEWMAN);
+			bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
 			try
 			{
 				double z = StartPoint.z;
@@ -584,9 +583,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// the change shows.
 				if (this.numericRefinish)
 				{
-                    document.Insert(baseWall, foilNode, Document.UndoMode.NONE);
+                    document.Insert(baseWall, foilNode, Document.UndoMode.None);
 					BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-					WallIntersector.AddOneWall(baseWall, foil, IntersectionMode.NO_INTERSECTION, true, false, baseObjectCollList);
+					WallIntersector.AddOneWall(baseWall, foil, IntersectionMode.Never, true, false, baseObjectCollList);
 					foreach (IBaseObject current in baseObjectCollList)
 					{
 						BaseWall baseWall2 = (BaseWall)current;
@@ -614,7 +613,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if ((baseWall != null) && (document.FindBaseObjectByGuid(baseWall.ObjectGuid) != null))
                 {
                     document.DocUndoManager.RemoveOneEntry();
-                    document.Remove(baseWall, Document.UndoMode.NONE);
+                    document.Remove(baseWall, Document.UndoMode.None);
                     if (this.theCursorType == WallTool.CursorType.TwoPointsSequenced)
                     {
                         count = 1;
@@ -637,7 +636,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 return;
             }
-            NumInputWallTool numInputWallTool = new NumInputWallTool(document, foil, null, null, Tool.ExclusiveMode.MODAL, this);
+            NumInputWallTool numInputWallTool = new NumInputWallTool(document, foil, null, null, Tool.ExclusiveMode.Exclusive, this);
             ToolStack toolStack = document.ToolStack;
             if (toolStack != null)
             {
@@ -647,7 +646,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void RebuildNewCursor()
         {
-            UpdateAllViews(ViewUpdateReason.REPAINT_ALL);
+            UpdateAllViews(ViewUpdateReason.InvalidateView);
             WallCursor wallCursor = cursor as WallCursor;
             if (wallCursor != null)
             {
@@ -657,7 +656,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 CreateCursor(false);
             }
-            UpdateAllViews();
+            UpdateAllViews(ViewUpdateReason.InvalidateView);
         }
 
         /// <summary>
@@ -748,7 +747,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             this.cursor = new WallCursor(this);
         }
 
-		protected override void ConstructionToolStarted()
+		protected void ConstructionToolStarted()
 		{
 			this.Count = 0;
 		}
@@ -759,10 +758,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// from the document and the tool marked as finished for good.
 			if (this.theCursorType == WallTool.CursorType.TwoPointsSequenced && this.numericRefinish)
 			{
-				this.finishResult = Tool.Result.FINISHED_FOR_GOOD;
+				this.finishResult = Tool.Result.Done;
 				foreach (BaseWall baseWall in this.walls)
 				{
-					this.document.Remove(baseWall, Document.UndoMode.NONE);
+					this.document.Remove(baseWall, Document.UndoMode.None);
 				}
 				Form viewForm = this.currentViewMap.View as Form;
 				if (viewForm != null)
@@ -776,7 +775,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// Closes a numeric input tool that is still on the tool stack on top of this one.
 			if (toolStack != null && toolStack.Peek() is NumInputWallTool)
 			{
-				toolStack.Pop(Tool.Result.NORMAL_FINISH);
+				toolStack.Pop(Tool.Result.Done);
 			}
 		}
 

@@ -2,7 +2,6 @@ using System;
 using System.Runtime.Serialization;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Java;
 using Torvolio.CyGUI.Base;
 using Torvolio.PrilaZo;
 using Torvolio.CyMath;

@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         internal PartsListExportProps()
         {
             var dos = new CyDialogDefaultsEventArgs();
-            dos.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.SettingType, this)];
+            dos.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, this)];
             //Defaults übergeben und evtl. vorsichtshalber Dialogdaten initialisieren, wenn es keine Default gibt
             if (!ReadDefaults(dos))
             {
@@ -93,8 +93,8 @@ namespace Torvolio.PlugIns.SolarPlants.Export
                 return false;
 
             var page = new PartsListDataPage();
-            page.ListImage = ResourceHelper.LoadBitmap("imgExport32");
-            page.TreeImage = ResourceHelper.LoadBitmap("imgExport16");
+            page.ListImage = Torvolio.CyCore.ResourceHelper.LoadBitmap("imgExport32");
+            page.TreeImage = Torvolio.CyCore.ResourceHelper.LoadBitmap("imgExport16");
 
             page.SetDataReference(this);
 
@@ -212,7 +212,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
                 return;
             }
 
-            InitializeControls();
+            InitializeComponent();
         }
         #endregion
 
@@ -221,7 +221,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         public override void PostInitialize()
         {
             base.PostInitialize();
-            InitializeControls();
+            InitializeComponent();
         }
         #endregion
 
@@ -234,7 +234,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
 
             updatingDialogData = true;
 
@@ -242,7 +242,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
             if (props == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.Error;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             UpdateDialogDataResult result;
@@ -256,7 +256,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
                     if (item.Checked)
                         props.PlantsToExport.Add((string)item.Tag);
                 }
-                result = UpdateDialogDataResult.DataUpdated;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {

@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
             for (int i = 1; i < handler.PlantList.Count; i++)
             {
                 PlantListItem plantListItem = handler.PlantList[i];
-                var plant = handler.GetPartsListById(plantListItem.Guid);
+                var plant = handler.BuildPartsList(plantListItem.Guid);
                 reportData.PlantsList.Add(plant);
                 reportData.PlantsToExport.Add(plant.Name);
             }

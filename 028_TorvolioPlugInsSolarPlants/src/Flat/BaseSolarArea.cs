@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         if (props is BaseProperties && ((BaseProperties) props).BaseObjectType == type)
           this.objectProps.Add((BaseProperties) ((CyDialogData) props).Clone());
       }
-      this.objectFlags |= 1U;
+      this.ObjectFlags |= BaseObjectFlags.ComplexRepresentation2D;
     }
 
     public BaseSolarArea(BaseSolarArea source)
@@ -75,9 +75,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
     {
       // Flag bit 0 is set only when no flags came from the stream; any stored flags are kept as
       // they were.
-      if (this.objectFlags != 0U)
+      if (this.ObjectFlags != 0)
         return;
-      this.objectFlags |= 1U;
+      this.ObjectFlags |= BaseObjectFlags.ComplexRepresentation2D;
     }
 
     protected override void OnAppliedData(AppliedDataEventArgs eventArgs)
@@ -93,11 +93,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       {
         switch (eventArgs.EventArgs.Reason)
         {
-          case DialogChangeReason.Valid:
+          case DialogChangeReason.FinishingDialog:
             this.ConstructSolidGeometry();
             this.visualizationObject = this.CreateVisualizationObject();
             break;
-          case DialogChangeReason.Update:
+          case DialogChangeReason.ApplyData:
             this.UpdateVisualizationObject();
             break;
         }
@@ -242,11 +242,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         bool flag = !ReferenceEquals((object) this, (object) this.GetRoot());
         if (!flag)
         {
-          object updateData = this.GetUpdateData(TreeMutationReason.Move);
-          this.UpdateTree(Document.UndoMode.Previous, updateData, false, true, false);
+          object updateData = this.GetUpdateData(TreeMutationReason.Transformed);
+          this.UpdateTree(Document.UndoMode.None, updateData, false, true, false);
         }
         else
-          this.UpdateBough((AECElement) this, Document.UndoMode.Previous);
+          this.UpdateBough((AECElement) this, Document.UndoMode.None);
       }
       else
         this.Rebuild(true);
@@ -265,7 +265,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
     public override ToolConstraint GetMutationConstraint(Tool tool, Modifications modification)
     {
       SolarAreaProperties props = this.Props;
-      if (props != null && ((modification & (Modifications.Move | Modifications.Rotate | Modifications.Scale | Modifications.Reflect)) != Modifications.None))
+      if (props != null && ((modification & (Modifications.Move | Modifications.Rotate | Modifications.Scale | Modifications.Mirror)) != Modifications.None))
         return new ToolConstraintPlane(props.Contour.GetPolygonPlane());
       else
         return base.GetMutationConstraint(tool, modification);
@@ -473,7 +473,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
     public void InitRows()
     {
       BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-      foreach (IAECElement child in (ElementList) this.Children)
+      foreach (IAECElement child in (Torvolio.CaltaRa.Collections.AECElementList) this.Children)
       {
         if (child is SolarModulRowElement moulRowElement)
           baseObjectCollList.Add((IBaseObject) moulRowElement);
@@ -532,7 +532,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
     internal void AddPlantPropsToRows(ISolarAreaPlantProperties props)
     {
       BasePropertiesCollList propertiesCollList = new BasePropertiesCollList();
-      foreach (BaseProperties property in (ElementList) this.Properties)
+      foreach (BaseProperties property in this.Properties)
       {
         if (property is ISolarAreaPlantProperties)
           propertiesCollList.Add(property);
@@ -583,17 +583,17 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         return;
       this.IPlantProperties?.InitRebuild();
       BaseObjectCollList baseObjectCollList1 = new BaseObjectCollList();
-      foreach (IAECElement child in (ElementList) this.Children)
+      foreach (IAECElement child in (Torvolio.CaltaRa.Collections.AECElementList) this.Children)
       {
         if (child is SolarModulRowElement moulRowElement)
           baseObjectCollList1.Add((IBaseObject) moulRowElement);
       }
-      BaseObjectCollList baseObjectCollList2 = new BaseObjectCollList((CollectionBase) baseObjectCollList1);
+      BaseObjectCollList baseObjectCollList2 = new BaseObjectCollList(baseObjectCollList1);
       // Only a GridFlex grid holds the per-field data needed to build rows; for any other grid
       // type every existing row child is removed.
       if (!(props.Grid is GridFlex grid))
       {
-        foreach (IAECElement element in (CollectionBase) baseObjectCollList2)
+        foreach (IAECElement element in baseObjectCollList2)
           this.RemoveChildElement(element, false);
       }
       else
@@ -655,7 +655,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             ++num1;
           }
         }
-        foreach (IBaseObject iBaseObject in (CollectionBase) baseObjectCollList2)
+        foreach (IBaseObject iBaseObject in baseObjectCollList2)
         {
           AECElement child = (AECElement) iBaseObject;
           this.RemoveChildElement((IAECElement) child, false);
@@ -665,7 +665,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
           return;
         // With the common distance turned on, every row gets the area-wide distance, which
         // overrides the per-row value taken from the grid layout above.
-        foreach (IAECElement child in (ElementList) this.Children)
+        foreach (IAECElement child in (Torvolio.CaltaRa.Collections.AECElementList) this.Children)
         {
           if (child is SolarModulRowElement moulRowElement2 && rowProperties.UseCommonRowDistance)
             moulRowElement2.RowProps.DistanceToNext = rowProperties.DistanceToNext;
@@ -709,7 +709,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       EditValueDialog editValueDialog = new EditValueDialog(0.0);
       editValueDialog.Description = Strings.strAdjustLevelDescription;
       editValueDialog.Title = Strings.mnuAdjustLevel;
-      editValueDialog.ValueType = NumericValueType.Double;
+      editValueDialog.ValueType = NumericValueType.Common;
       if (editValueDialog.ShowDialog((IWin32Window) Torvolio.CyCore.Application.MDIWindow) != DialogResult.OK)
         return;
       SolarAreaProperties props = this.Props;
@@ -774,7 +774,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
                 string displayText1 = props.Grid.Fields[index2, index3].GetDisplayText(index1, !props.Grid.SwapEastWest, this.displaySystemSetIndexOffset_, this.displaySystemIndexOffset_);
                 double toTextWidth1 = 0.0;
                 double toTextHeight1 = 0.0;
-                if (SolarPlants.ComputeSystemTextSize(graphics, props.Font, props.TextData, displayText1, ref toTextWidth1, ref toTextHeight1))
+                if (SolarPlants.RetrieveTextBox(graphics, props.Font, props.TextData, displayText1, ref toTextWidth1, ref toTextHeight1))
                 {
                   Vector3 pos = new Vector3(props.Grid.GetGridFieldTextPos(index2, index3, true));
                   pos.Transform(props.Grid.LocalToWorldTransformation);
@@ -785,7 +785,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
                 string displayText2 = props.Grid.Fields[index2, index3].GetDisplayText(index1, props.Grid.SwapEastWest, this.displaySystemSetIndexOffset_, this.displaySystemIndexOffset_);
                 double toTextWidth2 = 0.0;
                 double toTextHeight2 = 0.0;
-                if (SolarPlants.ComputeSystemTextSize(graphics, props.Font, props.TextData, displayText2, ref toTextWidth2, ref toTextHeight2))
+                if (SolarPlants.RetrieveTextBox(graphics, props.Font, props.TextData, displayText2, ref toTextWidth2, ref toTextHeight2))
                 {
                   Vector3 pos = new Vector3(props.Grid.GetGridFieldTextPos(index2, index3, false));
                   pos.Transform(props.Grid.LocalToWorldTransformation);
@@ -853,7 +853,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       }
       else
       {
-        SolarPlants.InitModuleBodies();
+        SolarPlants.EnsurePPOObjects();
         this.displayList_.Clear();
         // A null matrix means the default Y direction is kept; otherwise every module and tray is
         // turned by 90° about Z before it is placed.
@@ -865,8 +865,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             if (!props.Grid.Fields[x, y].IgnoreField && props.Grid.Fields[x, y].PlaceModule)
             {
               Vector2 gridFieldPoint = props.Grid.GetGridFieldPoint(x, y);
-              ISceneNode sceneNode = props.ModuleType.EndsWith("BL") ? (ISceneNode) SolarPlants.ModuleFrameBL.Clone() : (ISceneNode) SolarPlants.ModuleFrame.Clone();
-              V2DObjectList listOutline = (V2DObjectList) SolarPlants.ModuleOutline.Clone();
+              ISceneNode sceneNode = props.ModuleType.EndsWith("BL") ? (ISceneNode) SolarPlants.solarModuleBL.Clone() : (ISceneNode) SolarPlants.solarModule.Clone();
+              V2DObjectList listOutline = (V2DObjectList) SolarPlants.solarModuleV2.Clone();
               if (m != (Matrix4) null)
               {
                 sceneNode.LocalTransform.Transform(m);
@@ -875,7 +875,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
               // The body is lifted by half its box height so that it rests on the area plane
               // instead of being centred in it.
               sceneNode.LocalTransform.Move(gridFieldPoint.x, gridFieldPoint.y, 0.5 * sceneNode.WorldBounds.BoxHeight);
-              listOutline.Translate(gridFieldPoint.x, gridFieldPoint.y);
+              listOutline.Translate(new Vector2(gridFieldPoint.x, gridFieldPoint.y));
               foreach (V2DObject v2DobjectMaster in listOutline)
                 v2DobjectMaster.LineProps = !props.Grid.Fields[x, y].IsAssignable ? props.SystemLineProps : props.ModuleLineProps;
               this.visualizationObject.AddChild(sceneNode);
@@ -892,8 +892,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             if (props.Grid.Nodes[x, y].PlaceAnyTray)
             {
               Vector2 gridNodePoint = props.Grid.GetGridNodePoint(x, y);
-              ISceneNode sceneNode = (ISceneNode) SolarPlants.TrayBody.Clone();
-              V2DObjectList listOutline = (V2DObjectList) SolarPlants.TrayOutline.Clone();
+              ISceneNode sceneNode = (ISceneNode) SolarPlants.solarTray.Clone();
+              V2DObjectList listOutline = (V2DObjectList) SolarPlants.solarTrayV2.Clone();
               double adx = 0.0;
               double add = 0.0;
               if (props.Grid.Nodes[x, y].PlaceEndTrayAtStart)
@@ -911,7 +911,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
               if (!(Util.NearZero(adx) & Util.NearZero(add)))
               {
                 sceneNode.LocalTransform.Move(adx, add, 0.0);
-                listOutline.Translate(adx, add);
+                listOutline.Translate(new Vector2(adx, add));
               }
               if (m != (Matrix4) null)
               {
@@ -919,7 +919,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
                 listOutline.Transform(m);
               }
               sceneNode.LocalTransform.Move(gridNodePoint.x, gridNodePoint.y, 0.5 * sceneNode.WorldBounds.BoxHeight);
-              listOutline.Translate(gridNodePoint.x, gridNodePoint.y);
+              listOutline.Translate(new Vector2(gridNodePoint.x, gridNodePoint.y));
               this.visualizationObject.AddChild(sceneNode);
               this.displayList_.AddRange(listOutline);
             }
@@ -927,7 +927,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         }
         if (props.Grid.ProfileAxes != null)
         {
-          foreach (Line3 profileAxis in (Poly3List) props.Grid.ProfileAxes)
+          foreach (Line3 profileAxis in props.Grid.ProfileAxes)
             this.displayList_.Add((V2DObject) new V2DLine(new Line2(profileAxis), LineProperties.Default, V2DObjectBehaviorFlags.Active | V2DObjectBehaviorFlags.Selectable));
         }
         for (int index = 0; index < props.Contour.Contours.Count; ++index)
@@ -1028,19 +1028,19 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       SolarAreaProperties props = this.Props;
       if (props == null || this.visualizationObject == null || (props.Grid.ProfileAxes == null || props.Grid.ProfileAxes.Count == 0))
         return;
-      SolarPlants.UpdateProfile();
+      SolarPlants.EnsureFlatSystemProfile();
       // The profile material is added only to an empty list, so the first material stays the same
       // when this runs again.
       if (this.visualizationMaterials.Count == 0)
-        this.visualizationMaterials.Add(SolarPlants.ProfileMaterial);
+        this.visualizationMaterials.Add(SolarPlants.materialPPOPartsList);
       SolidCollList solidCollList = new SolidCollList();
-      foreach (Line3 profileAxis in (Poly3List) props.Grid.ProfileAxes)
+      foreach (Line3 profileAxis in props.Grid.ProfileAxes)
       {
         Solid profile = this.CreateProfile(profileAxis);
         if (profile != null)
           solidCollList.Add(profile);
       }
-      foreach (Solid solid in (CollectionBase) solidCollList)
+      foreach (Solid solid in solidCollList)
       {
         Color gray = Color.Gray;
         ISceneNode sceneNode = solid.VisualizationObject((IMaterialList) this.visualizationMaterials);
@@ -1059,12 +1059,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
     private Solid CreateProfile(Line3 axis)
     {
-      if (axis == null || Util.NearZero(axis.Length) || SolarPlants.ProfileGeometry == (Profile2) null)
+      if (axis == null || Util.NearZero(axis.Length) || SolarPlants.profileU == (Profile2) null)
         return (Solid) null;
       // Axes whose x values match run along Y, and all other axes are taken as running along X, so
       // slanted axes are not handled apart from that.
       bool xequal = axis.p1.x.NearEqual(axis.p2.x, 1E-05);
-      Poly3 chord = SolarPlants.ProfileGeometry.GetPoly3(true, WindingRule.Clockwise);
+      Poly3 chord = SolarPlants.profileU.GetPoly3(true, WindingRule.Clockwise);
       if (chord == null || !chord.IsValid)
         return (Solid) null;
       chord.Rotate(Vector3.zeroVector, Vector3.unitX, -Math.PI / 2.0);

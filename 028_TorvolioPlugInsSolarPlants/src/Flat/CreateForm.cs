@@ -205,7 +205,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
             if (this.eGrid != null)
             {
-                this.eGrid.SetProps(this);
+                this.eGrid.SetParent(this);
                 this.eGrid.Reconstruct(true);
             }
         }
@@ -383,7 +383,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
             // Runs for both modes so the grid always points back at the properties object that
             // owns it, not at the source it was copied from.
-            o.eGrid.SetProps(o);
+            o.eGrid.SetParent(o);
         }
 
         #endregion
@@ -459,6 +459,24 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
         public SolarAreaPropertiesPage() : this(false) { }
 
+        /// <summary>
+        /// With preInitialize only size and caption are read from resources and the controls are
+        /// built later in PostInitialize; otherwise they are built at once.
+        /// </summary>
+        public SolarAreaPropertiesPage(bool preInitialize)
+        {
+            if (preInitialize)
+            {
+                this.preInitialized = true;
+
+                ResourceManager resources = new ResourceManager(typeof(SolarAreaPropertiesPage));
+
+                this.preInitSize = (Size)resources.GetObject("$this.Size");
+                this.preInitText = resources.GetString("$this.Text");
+            }
+            else this.InitControls();
+        }
+
         #endregion
 
         #region Dispose
@@ -519,12 +537,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         {
             // Guards against re-entry when setting control values raises change events that call
             // back into this method.
-            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoResult;
+            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
             SolarAreaProperties props = this.Data as SolarAreaProperties;
-            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NotUpdated;
+            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
-            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.OK;
+            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
             this.updatingDialogData = true;
             try
@@ -535,13 +553,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
                     // refreshed from the area in every direction.
                     props.ObjectName = this.edtSolarPlantName.Text;
 
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataUpdated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
                     this.edtSolarPlantName.Text = props.ObjectName;
 
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.ControlsUpdated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
                 }
 
                 this.EnableControls();
@@ -670,7 +688,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             resources.ApplyResources(this.numLevelAbs, "numLevelAbs");
             this.numLevelAbs.MinValue = -100.0;
             this.numLevelAbs.Name = "numLevelAbs";
-            this.numLevelAbs.ValueType = Torvolio.CyGUI.Controls.NumericValueType.wuUnit_m;
+            this.numLevelAbs.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 
             // 
             // numLevelRel
@@ -680,7 +698,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             resources.ApplyResources(this.numLevelRel, "numLevelRel");
             this.numLevelRel.MinValue = -100.0;
             this.numLevelRel.Name = "numLevelRel";
-            this.numLevelRel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.wuUnit_m;
+            this.numLevelRel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 
             // 
             // numArea
@@ -690,7 +708,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             resources.ApplyResources(this.numArea, "numArea");
             this.numArea.MaxValue = 1000000.0;
             this.numArea.Name = "numArea";
-            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.wuUnit_m2;
+            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Area;
 
             //
             // lblLevelAbs
@@ -935,12 +953,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
         protected override Torvolio.CyGUI.Base.UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoResult;
+            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
             SolarAreaProperties props = this.Data as SolarAreaProperties;
-            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NotUpdated;
+            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
-            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.OK;
+            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
 
             this.updatingDialogData = true;
             try
@@ -954,14 +972,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
                     this.partsList.FlatRoofProfileRmPrice = numLinePrice.Value;
                     this.partsList.StandPrice = numStandPrice.Value;
 
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataUpdated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
                     numModulePrice.Value = partsList.ModulePrice;
                     numLinePrice.Value = partsList.FlatRoofProfileRmPrice;
                     numStandPrice.Value = partsList.StandPrice;
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.ControlsUpdated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
                 }
 
                 this.UpdateLabelQty();
@@ -1096,7 +1114,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         {
             Torvolio.CyGUI.Base.CyDialogDefaultsEventArgs eventArgs = new Torvolio.CyGUI.Base.CyDialogDefaultsEventArgs();
             eventArgs.ConfigCategory = Torvolio.PrilaZo.GlobalConfig.Categories[
-                Torvolio.PrilaZo.GlobalConfig.GetCategoryName(Torvolio.PrilaZo.Configuration.CyConfigCategoryType.InAppType, partsList), true];
+                Torvolio.PrilaZo.GlobalConfig.GetCategoryName(Torvolio.PrilaZo.Configuration.CyConfigCategoryType.DefaultDialogData, partsList), true];
 
             this.partsList.WriteDefaults(eventArgs);
         }

@@ -50,14 +50,14 @@ namespace GridTools
         private Vector3 dirYOld = new Vector3(Vector3.unitY);
 
         public GridOriginTool(Document doc, BFoil foil, eCursorGridOriginType type) :
-            base(doc, foil, Strings.strToolSetOrigin, null, Tool.ExclusiveMode.None)
+            base(doc, foil, Strings.strToolSetOrigin, null, Tool.ExclusiveMode.Exclusive)
         {
             restrictToWorkingPlane = false;
             cursorType = type;
         }
 
         public GridOriginTool(Document doc, BFoil foil, eCursorGridOriginType type, string undoText) :
-            base(doc, foil, undoText, null, Tool.ExclusiveMode.None)
+            base(doc, foil, undoText, null, Tool.ExclusiveMode.Exclusive)
         {
             restrictToWorkingPlane = false;
             cursorType = type;
@@ -115,7 +115,7 @@ namespace GridTools
             {
                 running = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
 
-                document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.GeometryModification,
+                document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed,
                                                     referenceArea, undoText);
 
                 referenceArea.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
@@ -140,23 +140,23 @@ namespace GridTools
                 // Uses dirX and dirY unchanged, so only the origin moves.
                 ApplyGrid(position, dirX, dirY);
                 SolarPlants.UpdateSolarWidget(Application.ActiveDocument);
-                return Result.JobOverNoAbort;
+                return Result.Done;
             }
-            catch { return Result.JobOverNoAbort; }
+            catch { return Result.Done; }
         }
 
         private Result RotateGrid()
         {
             try
             {
-                Result result = Result.JobOverNoAbort;
+                Result result = Result.Done;
                 switch (step)
                 {
                     case 0:
                         step = 1;
                         UpdateFromCursor();
                         // None keeps the tool running for the second click.
-                        result = Result.None;
+                        result = Result.GoOn;
                         break;
 
                     case 1:
@@ -178,7 +178,7 @@ namespace GridTools
                         if (setPlaneDlg.ShowDialog() != System.Windows.Forms.DialogResult.OK)
                         {
                             step = 0;
-                            return Result.JobOverNoAbort;
+                            return Result.Done;
                         }
 
                         // Values within 0.001 of the computed angle count as unchanged. This keeps
@@ -217,7 +217,7 @@ namespace GridTools
                 SolarPlants.UpdateSolarWidget(Application.ActiveDocument);
                 return result;
             }
-            catch { return Result.JobOverNoAbort; }
+            catch { return Result.Done; }
         }
 
         protected override Result TransferPoint(Vector3 point)

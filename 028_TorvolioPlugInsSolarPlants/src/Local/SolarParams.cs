@@ -79,10 +79,10 @@ namespace Torvolio.PlugIns.SolarPlants.Local
         /// </summary>
         public UpdateDialogDataResult UpdateDialogData(bool updateDialogData, SolarReimbursementData solarReimbursementData)
         {
-            if (_updating) return UpdateDialogDataResult.Failed;
-            if (solarReimbursementData == null) return UpdateDialogDataResult.InvalidInput;
+            if (_updating) return UpdateDialogDataResult.DataInvalid;
+            if (solarReimbursementData == null) return UpdateDialogDataResult.DataInvalid;
 
-            UpdateDialogDataResult result = UpdateDialogDataResult.SetDataFailed;
+            UpdateDialogDataResult result = UpdateDialogDataResult.DataInvalid;
 
             _updating = true;
             _reimbursementData = solarReimbursementData;
@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
                     solarReimbursementData.Boundaries[1] = numBoundary2.Value / 1000; // Scale unit from kW to MW;
                     solarReimbursementData.Boundaries[2] = numBoundary3.Value / 1000; // Scale unit from kW to MW;
 					solarReimbursementData.Boundaries[3] = numBoundary4.Value / 1000; // Scale unit from kW to MW;
-					result = UpdateDialogDataResult.GetDataSucceeded;
+					result = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 					numBoundary2.Value = solarReimbursementData.Boundaries[1] * 1000; // Scale unit from MW to kW;
 					numBoundary3.Value = solarReimbursementData.Boundaries[2] * 1000; // Scale unit from MW to kW;
 					numBoundary4.Value = solarReimbursementData.Boundaries[3] * 1000; // Scale unit from MW to kW;
-					result = UpdateDialogDataResult.SetDataSucceeded;
+					result = UpdateDialogDataResult.DialogUpdated;
                 }
 
                 // Raised after either direction, including the initial load, with null sender and
@@ -244,7 +244,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel1, "numLevel1");
 			this.numLevel1.Name = "numLevel1";
 			this.numLevel1.Value = ((double)(0.127));
-			this.numLevel1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
+			this.numLevel1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
 			this.numLevel1.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// numLevel2
@@ -254,7 +254,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel2, "numLevel2");
 			this.numLevel2.Name = "numLevel2";
 			this.numLevel2.Value = ((double)(0.1236));
-			this.numLevel2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
+			this.numLevel2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
 			this.numLevel2.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// numLevel3
@@ -264,7 +264,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel3, "numLevel3");
 			this.numLevel3.Name = "numLevel3";
 			this.numLevel3.Value = ((double)(0.1109));
-			this.numLevel3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
+			this.numLevel3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
 			this.numLevel3.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// lblLevel4
@@ -290,7 +290,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel4, "numLevel4");
 			this.numLevel4.Name = "numLevel4";
 			this.numLevel4.Value = ((double)(0.0891));
-			this.numLevel4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
+			this.numLevel4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
 			this.numLevel4.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// SolarParams

@@ -74,11 +74,11 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             catch { }
 
 
-            GenericFlatOpposed.GenericFlatOpposedProperties genericFlatOpposed = null;
-            GenericFlatStandard.GenericFlatProperties genericFlatStandard = solarPlant.IPlantProperties as GenericFlatStandard.GenericFlatProperties;
+            Flat.GenericFlatOpposed.GenericFlatOpposedProperties genericFlatOpposed = null;
+            Flat.GenericFlatStandard.GenericFlatProperties genericFlatStandard = solarPlant.IPlantProperties as Flat.GenericFlatStandard.GenericFlatProperties;
             if (genericFlatStandard == null)
             {
-                genericFlatOpposed = solarPlant.IPlantProperties as GenericFlatOpposed.GenericFlatOpposedProperties;
+                genericFlatOpposed = solarPlant.IPlantProperties as Flat.GenericFlatOpposed.GenericFlatOpposedProperties;
             }
 
             if (genericFlatStandard != null || genericFlatOpposed != null)

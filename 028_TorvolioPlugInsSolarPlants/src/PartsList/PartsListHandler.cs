@@ -160,7 +160,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
       foreach (IBaseObject item in e.Objects)
       {
         if (item is BaseRoofShapeEx baseRoofShapeEx)
-          SolarPlants.hf(item.Document, baseRoofShapeEx);
+          SolarPlants.UpdateRoofSolarPlants(item.Document, baseRoofShapeEx);
 
         if ((item is BaseChimney) || (item is BaseRoofWindow))
           UpdatePlantsAffectedBy(item);
@@ -274,7 +274,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
       // areas start at 1.
       plantItems.Add(new PlantListItem(Guid.Empty, Strings.strAllPlants));
       BEnvironment environment = AECManager.GetEnvironment(activeDocument);
-      foreach (IBaseObject item in environment.GetObjects(ObjectSearchScope.ActiveDocument, null, typeof(BaseSolarPlant)))
+      foreach (IBaseObject item in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseSolarPlant)))
       {
         BaseSolarPlant baseSolarPlant = (BaseSolarPlant)item;
         flag = true;
@@ -293,7 +293,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
           baseSolarPlant.PlantProps.AppliedToObject += OnPlantUpdated;
       }
 
-      foreach (IBaseObject item2 in environment.GetObjects(ObjectSearchScope.ActiveDocument, null, typeof(BaseSolarArea)))
+      foreach (IBaseObject item2 in environment.GetObjects(ObjectSearchScope.Document, null, typeof(BaseSolarArea)))
       {
         BaseSolarArea baseSolarArea = (BaseSolarArea)item2;
         flag = true;
@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
       // The panel is only brought into view when the document has at least one plant or area.
       if (flag)
       {
-        DockableWindow dockableWindow = SolarPlants.gk.Parent as DockableWindow;
+        DockableWindow dockableWindow = SolarPlants.partsListHandlingControl.Parent as DockableWindow;
         if (dockableWindow != null && dockableWindow.Pane.Closed)
         {
           dockableWindow.Pane.Show();
@@ -365,7 +365,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
     internal PlantPartsList BuildSummaryPartsList()
     {
       PlantPartsList plantPartsList = new PlantPartsList();
-      plantPartsList.Name = ResourceHelper.GetString("strSumPartsList");
+      plantPartsList.Name = Torvolio.CyCore.ResourceHelper.GetString("strSumPartsList");
       plantPartsList.ID = Guid.Empty.ToString();
       // Index 0 is the "all plants" entry with Guid.Empty; starting at 1 keeps BuildPartsList from
       // calling back into this method without end.
@@ -440,7 +440,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         PartsListRebuilded(null, null);
       }
       // The parts-list panel is reopened if the user had closed it.
-      DockableWindow dockableWindow = SolarPlants.gk.Parent as DockableWindow;
+      DockableWindow dockableWindow = SolarPlants.partsListHandlingControl.Parent as DockableWindow;
       if (dockableWindow != null && dockableWindow.Pane.Closed)
       {
         dockableWindow.Pane.Show();
@@ -473,8 +473,8 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
 
       switch (e.Description)
       {
-        case BaseObjectEventDescription.Append:
-        case BaseObjectEventDescription.AddObject:
+        case BaseObjectEventDescription.Added:
+        case BaseObjectEventDescription.Inserted:
           // New objects get a numbered default name, and the post-increment moves the counter on
           // for the next one.
           plantItems.Add(new PlantListItem(e.Sender.ObjectGuid, String.Format(Strings.strSolarPlantCounter, plantCounter++)));
@@ -502,8 +502,8 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             UpdatePartsList(area1);
           }
           break;
-        case BaseObjectEventDescription.Remove:
-        case BaseObjectEventDescription.DeleteObject:
+        case BaseObjectEventDescription.Removed:
+        case BaseObjectEventDescription.Deleted:
           // If no entry matches, Find returns null and Remove leaves the list unchanged.
           plantItems.Remove(plantItems.Find(entry => entry.Guid == e.Sender.ObjectGuid));
           PartsListRebuilded?.Invoke(null, null);
@@ -537,7 +537,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
       {
         PartsListRebuilded(null, null);
       }
-      DockableWindow dockableWindow = SolarPlants.gk.Parent as DockableWindow;
+      DockableWindow dockableWindow = SolarPlants.partsListHandlingControl.Parent as DockableWindow;
       if (dockableWindow != null && dockableWindow.Pane.Closed)
       {
         dockableWindow.Pane.Show();

@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
       }
       catch //set an acceptable value, default case
       {
-        this.UnitType = UnitType.Stk;
+        this.UnitType = ArticleUnit.Stk;
       }
 
       // A failed parse leaves the dimension at 0.

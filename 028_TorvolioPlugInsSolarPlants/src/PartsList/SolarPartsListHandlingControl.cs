@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             // Columns come only from the ColumnInfo list below, so bound properties that are not
             // listed do not appear.
             dataGridPartsList.AutoGenerateColumns = false;
-            string pathImages = System.IO.Path.Combine(CyUtil.GlobalConfig.AppPlugInPath, "SelteNor\\Images");
+            string pathImages = System.IO.Path.Combine(Torvolio.PrilaZo.GlobalConfig.AppPlugInPath, "SelteNor\\Images");
             if (System.IO.Directory.Exists(pathImages))
             {
                 foreach (string path in System.IO.Directory.GetFiles(pathImages, "*.png"))
@@ -80,9 +80,9 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             CyCore.Application.DocManager.DocumentLoaded += this.OnActiveDocumentChange;
 
 
-            CyUtil.VersionResources.ReadOpen();
-            CyUtil.VersionResources.ReadValue("strRequestMailAddress", string.Empty);
-            CyUtil.VersionResources.ReadClose();
+            Torvolio.PrilaZo.VersionResources.ReadOpen();
+            Torvolio.PrilaZo.VersionResources.ReadValue("strRequestMailAddress", string.Empty);
+            Torvolio.PrilaZo.VersionResources.ReadClose();
 
 
             m_handler = new PartsListHandler();
@@ -171,7 +171,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
                 PlantListItem plantListItem = cboPlantList.SelectedItem as PlantListItem;
                 if (plantListItem != null)
                 {
-                    PlantPartsList plantPartsList = m_handler.GetPartsListFromPlant(plantListItem.Guid);
+                    PlantPartsList plantPartsList = m_handler.BuildPartsList(plantListItem.Guid);
                     lblSumValue.Text = plantPartsList.Sum.ToString("C");
                     SetDataSource(plantPartsList);
                 }
@@ -359,7 +359,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             //Nettosumme der Position ändern
             if (plItem != null)
             {
-                PlantPartsList plantPartsList = m_handler.GetPartsListFromPlant(plItem.Guid);
+                PlantPartsList plantPartsList = m_handler.BuildPartsList(plItem.Guid);
                 // The total is recomputed from the handler, not from the grid rows.
                 lblSumValue.Text = plantPartsList.Sum.ToString("C2");
             }
@@ -380,7 +380,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         private void OnSelectionChanged(object sender, EventArgs e)
         {
 
-            CyAEC.Elements.BaseSolarPlant plant = sender as CyAEC.Elements.BaseSolarPlant;
+            Torvolio.CaltaRa.Elements.BaseSolarPlant plant = sender as Torvolio.CaltaRa.Elements.BaseSolarPlant;
             if (plant != null)
             {
                 foreach (object obj in cboPlantList.Items)

@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
         public MountingOptionsControl()
         {
             InitializeComponent();
-            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.CATEGORY_SOLARPANEL];
+            catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanels];
 
             catalogFileSelector.FileChanged += fileSelector_FileChanged;
         }
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             // The check box is checked for any orientation other than Horizontal.
             // UpdateMountingProps maps checked back to Vertical.
-            chkModuleHorizontalAlignment.Checked = (mSolarPanel.Orientation != PanelOrientation.Horizontal) ? true : false;
+            chkModuleHorizontalAlignment.Checked = (mSolarPanel.Orientation != PanelOrientation.Landscape) ? true : false;
 
             // Keeps the system settings orientation in step with the panel orientation before the
             // layer values below are read.
@@ -205,7 +205,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             chkModuleHorizontalAlignment.Enabled = true;
 
-            mSolarPanel.Orientation = chkModuleHorizontalAlignment.Checked ? PanelOrientation.Vertical : PanelOrientation.Horizontal;
+            mSolarPanel.Orientation = chkModuleHorizontalAlignment.Checked ? PanelOrientation.Portrait : PanelOrientation.Landscape;
 
 
             // Start with no cross layer. Only the two-layer branch below sets a cross direction.
@@ -429,7 +429,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                 }
                 else
                 {
-                    mSolarPanel.PanelType = BaseRoofPanelProperties.RoofPanelType.STANDARD;
+                    mSolarPanel.PanelType = BaseRoofPanelProperties.RoofPanelType.SolarModule;
                 }
 
                 if (vecObjSize != null)
@@ -483,7 +483,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
 
                 string sFilePath = e.FileName;
-                IFileTypeCategory FileTypeCategory = IOManager.IOCategories[AECCategoryType.CATEGORY_SOLARPANEL];
+                IFileTypeCategory FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanels];
                 // The object file is stored relative to the default paths of the solar panel
                 // category.
                 mSystemProps.SystemSettings.Module.ObjectFile = FileTypeCategory.DefaultPaths.GetRelativePath(sFilePath);
@@ -508,7 +508,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // prototype. The true argument is passed with the lookup.
             CyDialogDefaultsEventArgs eConfig = new CyDialogDefaultsEventArgs();
 
-            eConfig.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.LIST_PROTOTYPE, mPartsListProps), true];
+            eConfig.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, mPartsListProps), true];
 
             mPartsListProps.WriteDefaults(eConfig);
 
@@ -820,7 +820,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // 
             // catalogFileSelector
             // 
-            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.SolarPanel;
+            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
             this.catalogFileSelector.DisplayFilter = null;
             resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
             this.catalogFileSelector.Name = "catalogFileSelector";

@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 				this.maxWindload = info.GetDouble("maxWindload");
 				// Each later field is read only above the version that introduced it. Fields from
 				// version 5 are therefore read only when the version is at least 5.
-				int version = CyUtil.Serialization.Util.GetCurrentClassVersion(this.GetType().FullName);
+				int version = Torvolio.PrilaZo.Serialization.Util.GetCurrentClassVersion(this.GetType().FullName);
 
 				if (version > 1)
 				{

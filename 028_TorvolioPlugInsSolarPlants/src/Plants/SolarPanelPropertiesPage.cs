@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             this.initiallyFocusedControl = this.edtWidth;
             // The selector lists files of the plant I/O category only.
-            this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Plant];
+            this.catalogFileSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.SolarPanels];
             
             // Each editor reports both in-progress edits (ValueChanging) and committed values
             // (ValueChanged), so the page is marked changed while typing and the view is refreshed
@@ -108,13 +108,13 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // copying half-updated controls back into the data.
             if (this.updatingDialogData == true)
             {
-                return UpdateDialogDataResult.Ambigious;
+                return UpdateDialogDataResult.DialogIndeterminate;
             }
 
             BaseSolarPanelProperties solarpanelProps = this.Data as BaseSolarPanelProperties;
             if (solarpanelProps == null)
             {
-                return UpdateDialogDataResult.StoppedNoData;
+                return UpdateDialogDataResult.DataTypeInvalid;
             }
 
             // The flag is set only after the null-data check, so a page without panel data never
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                 solarpanelProps.Depth = this.edtDepth.Value;
                 solarpanelProps.ObjectFile = this.catalogFileSelector.File;
                 solarpanelProps.PeakPower = this.numPeakPower.Value;
-                result = UpdateDialogDataResult.StoppedChanged;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -138,7 +138,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                 this.edtDepth.Value = solarpanelProps.Depth;
                 this.catalogFileSelector.File = solarpanelProps.ObjectFile;
                 this.numPeakPower.Value = solarpanelProps.PeakPower;
-                result = UpdateDialogDataResult.StoppedNoChange;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             
             // When the properties carry no file info, the product and company labels and links are
@@ -232,7 +232,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                         {
                             // The catalog article is matched by its name against the loaded scene
                             // node's name, and the first match wins.
-                            ModuleArticle plantsList = SolarPlants.PartsList.PartsListHandler.Panels.Find(delegate (SolarPlants.PartsList.ModuleArticle m)
+                            ModuleArticle plantsList = Torvolio.PlugIns.SolarPlants.PartsList.PartsListHandler.Panels.Find(delegate (Torvolio.PlugIns.SolarPlants.PartsList.ModuleArticle m)
                             {
                                 return m.ArticleName == newObject.Name;
                             });
@@ -329,7 +329,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.edtDepth, "edtDepth");
             this.edtDepth.LabelWidth = 36;
             this.edtDepth.Name = "edtDepth";
-            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtHeight
             // 
@@ -337,7 +337,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.edtHeight, "edtHeight");
             this.edtHeight.LabelWidth = 36;
             this.edtHeight.Name = "edtHeight";
-            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // edtWidth
             // 
@@ -345,7 +345,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.edtWidth, "edtWidth");
             this.edtWidth.LabelWidth = 36;
             this.edtWidth.Name = "edtWidth";
-            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
+            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
             // 
             // lblHeight
             // 
@@ -388,11 +388,11 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.numPeakPower, "numPeakPower");
             this.numPeakPower.MaxValue = 10000;
             this.numPeakPower.Name = "numPeakPower";
-            this.numPeakPower.ValueType = NumericValueType.CyPower;
+            this.numPeakPower.ValueType = NumericValueType.Power;
             // 
             // catalogFileSelector
             // 
-            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Modules;
+            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
             this.catalogFileSelector.DisplayFilter = null;
             resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
             this.catalogFileSelector.Name = "catalogFileSelector";

@@ -20,7 +20,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 	/// </summary>
 	public class SolarPlantCursor : CursorStandard
 	{
-		public SolarPlantCursor(Torvolio.CyCore.Tools.Tool tool) : base(tool, CursorType.User)
+		public SolarPlantCursor(Torvolio.CyCore.Tools.Tool tool) : base(tool, CursorType.None)
 		{
 		}
 
@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 							// parent offset; e.g. 0.04 panel, 0.1 offset, zero parents gives 0.12.
 							double depth = 0.5 * panelProps.Depth;
 							depth += extendedProps.OffsetZ;
-							if ((panelProps.PositionType) == BaseRoofPanelProperties.RoofPanelPositionType.OnRoof)
+							if ((panelProps.PositionType) == BaseRoofPanelProperties.RoofPanelPositionType.OnCladding)
 								depth += cursoredSolarPlant.ParentDepthOffset;
 							depth += panelProps.DepthOffset;
 							

@@ -81,23 +81,23 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // Guards against re-entry while an update is running; the flag is reset in the finally
             // block even if an exception occurs.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoChange;
+                return UpdateDialogDataResult.NoOperation;
 
             if (!(Data is BaseSolarPlantProperties))
-                return UpdateDialogDataResult.InvalidValue;
+                return UpdateDialogDataResult.DataInvalid;
 
             // Stays Error only if an exception is caught; otherwise the result just reports the
             // direction, because the previews already hold the live property objects.
-            UpdateDialogDataResult result = UpdateDialogDataResult.Error;
+            UpdateDialogDataResult result = UpdateDialogDataResult.DataInvalid;
 
             updatingDialogData = true;
 
             try
             {
                 if (updateDialogData)
-                    result = UpdateDialogDataResult.ApplyValueSuccess;
+                    result = UpdateDialogDataResult.DataValidated;
                 else
-                    result = UpdateDialogDataResult.GetValueSuccess;
+                    result = UpdateDialogDataResult.DialogUpdated;
             }
             catch (Exception exception)
             {

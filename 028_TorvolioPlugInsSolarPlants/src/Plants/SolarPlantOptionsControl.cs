@@ -148,14 +148,14 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 				{
 					txtPlantName.Text = plantProps.ObjectName;
 
-					mountingOptionsControl.InvokeUpdateDialog(plantProps, baseExtendedProps, this.PanelProps, this.PartsListProps);
+					mountingOptionsControl.SetProperties(plantProps, baseExtendedProps, this.PanelProps, this.PartsListProps);
 				}
 
 				// Common parameters are refreshed on their own only when no full initialisation
 				// has just done it.
 				if (!initSystemParams && updateCommonParams)
 				{
-					mountingOptionsControl.InvokeUpdateDialog(true);
+					mountingOptionsControl.SetValues(true);
 				}
 			}
 			finally
@@ -175,7 +175,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 			// so the caller's suppression is kept.
 			enableEventHandlers = true;
 
-			mountingOptionsControl.InvokeUpdateDialog(true);
+			mountingOptionsControl.SetValues(true);
 
 			enableEventHandlers = oldEnableEventHandlers;
 

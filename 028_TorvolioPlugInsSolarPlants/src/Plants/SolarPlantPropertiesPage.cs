@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 				}
 			}
 
-			mountingOptionsControl.InvokeUpdateDialog(
+			mountingOptionsControl.SetProperties(
 				data,
 				roofSolarPlantProps,
 				panelProps,
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 				UpdateDialogData(false);
 
 			// in this case page's data should be updated
-			this.mountingOptionsControl.InvokeUpdateDialog(true);
+			this.mountingOptionsControl.SetValues(true);
 		}
 
 		/// <summary>
@@ -127,13 +127,13 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 			// Re-entrant calls during an update are refused, so writing the name to the text box
 			// cannot start another update.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.InvalidParameter;
+				return UpdateDialogDataResult.DataInvalid;
 
 			Torvolio.CaltaRa.Elements.RoofPanels.BaseSolarPlantProperties data = this.Data as Torvolio.CaltaRa.Elements.RoofPanels.BaseSolarPlantProperties;
 			if(data == null)
-				return UpdateDialogDataResult.Error;
+				return UpdateDialogDataResult.DataInvalid;
 
-			UpdateDialogDataResult result = UpdateDialogDataResult.DataValid;
+			UpdateDialogDataResult result = UpdateDialogDataResult.DataValidated;
 			updatingDialogData = true;
 			try
 			{
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 				{
 					txtName.Text = data.ObjectName;
 
-					result = UpdateDialogDataResult.DataChanged;
+					result = UpdateDialogDataResult.DialogUpdated;
 				}
 			}
 			catch(Exception e)

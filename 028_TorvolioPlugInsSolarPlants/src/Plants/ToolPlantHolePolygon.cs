@@ -23,7 +23,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     #region COnstructors
 
     public ToolPlantHolePolygon(Document doc, BFoil foil) :
-      base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Document, PolyType.Endless)
+      base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Exclusive, PolyType.Polygon)
     {
       restrictToWorkingPlane = false;
     }
@@ -45,13 +45,13 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
       {
         //try creating the hole
         if (this.CreateNewSolarHole())
-          return Tool.Result.Success;
+          return Tool.Result.Done;
         else
         {//nope, probably bad polygon
           // A rejected polygon is dropped completely, and Repeat keeps the tool running so the
           // user can draw again.
           this.Poly.Points.Clear();
-          return Tool.Result.Repeat;
+          return Tool.Result.GoOn;
         }
       }
 
@@ -63,19 +63,19 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     {
       //if we recieved a valid point, then check for the resulting polygon for closure,
       //closes the poly when the points are identical
-      if (base.TransferPoint(point) == Tool.Result.Success && this.Poly.IsValid)
+      if (base.TransferPoint(point) == Tool.Result.Done && this.Poly.IsValid)
       {
         //try creating the hole
         if (this.CreateNewSolarHole())
-          return Tool.Result.Success;
+          return Tool.Result.Done;
         else
         {//nope, probably bad polygon
           this.Poly.Points.Clear();
-          return Tool.Result.Repeat;
+          return Tool.Result.GoOn;
         }
       }
 
-      return Result.Repeat;
+      return Result.GoOn;
     }
 
     public override void OnDataReceived(Result result)
@@ -105,15 +105,15 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
       var retval = base.OnKeyDown(sender, e, viewMap);
 
       //if ENTER/Return key was pressed, we are closing the polygon for a hole, if all prerequisites are met
-      if (retval == Tool.Result.Success)
+      if (retval == Tool.Result.Done)
       {
         //try creating the hole
         if (this.CreateNewSolarHole())
-          return Tool.Result.Success;
+          return Tool.Result.Done;
         else
         {//nope, probably bad polygon
           this.Poly.Points.Clear();
-          return Tool.Result.Repeat;
+          return Tool.Result.GoOn;
         }
       }
 
@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
         this.Solar.FinalizeUpdate(initState);
 
-        SolarPlants.PublishPvModule(this.Solar);
+        SolarPlants.UpdatePartsList(this.Solar);
       }
       catch(System.Exception ex)
       {

@@ -23,7 +23,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     #region Constructors
 
     public ToolPlantHoleRectangle(Document doc, BFoil foil)
-      : base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Document, 2)
+      : base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Exclusive, 2, RectType.Rectangle2Point)
     {
       restrictToWorkingPlane = false;
     }
@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     {
       //if we recieved a valid point, then check for the resulting polygon for closure,
       //closes the poly when the points are identical
-      if (base.TransferPoint(point) == Result.Success && Points.Count >= 2 && this.Solar != null)
+      if (base.TransferPoint(point) == Result.Done && Points.Count >= 2 && this.Solar != null)
       {
         //lets try getting a valid reference plane
         if (hole == null)
@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
           // Count is reset along with Points so the base tool starts over at the first corner.
           this.Points.Clear();
           this.Count = 0;
-          return Result.Repeat;
+          return Result.GoOn;
         }
         
         // As in the polygon tool, an exception is logged and Success is still returned.
@@ -76,17 +76,17 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
           this.Solar.FinalizeUpdate(initState);
 
-          SolarPlants.PublishPvModule(this.Solar);
+          SolarPlants.UpdatePartsList(this.Solar);
         }
         catch(System.Exception ex)
         {
           Logging.Log(this, ex);
         }
 
-        return Result.Success;
+        return Result.Done;
       }
 
-      return Result.Repeat;
+      return Result.GoOn;
     }
 
     public override void OnDataReceived(Result result)

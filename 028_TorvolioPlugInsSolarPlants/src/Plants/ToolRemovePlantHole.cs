@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     /// AreaHoles.
     /// </summary>
     public ToolRemovePlantHole(Document doc, BFoil foil)
-      : base(doc, foil)
+      : base(doc, foil, null, null, default(Tool.ExclusiveMode))
     {
       restrictToWorkingPlane = false;
 
@@ -174,18 +174,18 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             {
               plant.FinalizeUpdate(initState);
 
-              SolarPlants.PublishPvModule(plant);
+              SolarPlants.UpdatePartsList(plant);
             }
 
             // The snapshot is not refreshed, so the removed hole stays listed in AreaHoles for
             // this tool's lifetime.
-            return Result.Success;
+            return Result.Done;
           }
 
         }
       }
 
-      return Result.Repeat;
+      return Result.GoOn;
     }
 
     #endregion

@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 
 
     public SolarPlantTool (Document doc, BFoil foil)
-      : base(doc, foil, ResourceHelper.GetString("strSolarPanelPlural"), null, default(Tool.ExclusiveMode), 1) { }
+      : base(doc, foil, Torvolio.CaltaRa.ResourceHelper.GetString("strSolarPanelPlural"), null, default(Tool.ExclusiveMode), 1) { }
 
     public void Initialize (string fileName)
     {
@@ -299,10 +299,10 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
         brsProps.RoofPitch = Util.RoundToInt(Util.RadiansToDegrees(
           InsertionRoofCrease.Pitch));
 
-        IxreTia.Crease creaseTrapez = InsertionRoofCrease as IxreTia.Crease;
+        FenviVan.MelvaTix.IxreTia.Crease creaseTrapez = InsertionRoofCrease as FenviVan.MelvaTix.IxreTia.Crease;
         if (creaseTrapez != null && creaseTrapez.ParentRoof != null)
         {
-          IxreTia.Crease BatiDefaultCrease = creaseTrapez.ParentRoof.RoofProps.DefaultCrease as IxreTia.Crease;
+          FenviVan.MelvaTix.IxreTia.Crease BatiDefaultCrease = creaseTrapez.ParentRoof.RoofProps.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
           if (BatiDefaultCrease != null && BatiDefaultCrease.TrapezCladding.Create)
           {
             brsProps.SystemSettings.RoofCladdingType = RoofCladdingType.Trapeze;
@@ -354,7 +354,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
       if (InsertionRoofCrease == null || !ValidPosition)
       {
         sCursor.Lines3DClear();
-        sCursor.TypeOfCursor = CursorStandard.CursorType.Curs_Standard;
+        sCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
         if (InsertionRoofCrease != null)
         {
           FormCursor = Cursors.No;
@@ -531,7 +531,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
     {
       Result res = base.Finish(aborted);
       // An aborted tool always gives Discard, whatever the base returned.
-      return aborted ? Result.Discard : res;
+      return aborted ? Result.Abort : res;
     }
 
     protected override Result TransferPoint(Vector3 point)
@@ -539,15 +539,15 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
       base.TransferPoint(point);
 
       if (InsertionRoofCrease == null || !ValidPosition)
-        return Result.Nothing;
+        return Result.GoOn;
 
       BaseSolarPlant plant = cursoringObject as BaseSolarPlant;
       if (plant == null)
-        return Result.Cancel;
+        return Result.Abort;
 
       // Invalidation is held back during insertion; it is re-enabled only if this call turned it
       // off.
-      bool modified = document.DisableAllViewMans(ViewManEnableToggleFlags.ProcessInvalidate);
+      bool modified = document.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
 
       try
       {
@@ -556,7 +556,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
         document.CheckBaseObjectLimit(typeof(BaseSolarPlant), true,
           (plant.PlantProps.CountX * plant.PlantProps.CountY));
 
-        if (plant.PlantProps.GetNumberOfModules() == 0) return Result.Nothing;
+        if (plant.PlantProps.GetNumberOfModules() == 0) return Result.GoOn;
 
         BaseRoofSolarPlantProperties brsProps = plant.ExtendedProps as BaseRoofSolarPlantProperties;
 
@@ -574,7 +574,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 
         if (newPlant == null)
         {
-          return Result.Cancel;
+          return Result.Abort;
         }
 
         // The clone gets no insertion parent and checks its crease, unlike the cursor object.
@@ -592,7 +592,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 
         InsertionRoofCrease.ParentRoofElement.AddChildElement(newPlant, false);
         // Inserting the plant is recorded as one undo entry.
-        document.DocUndoManager.OpenEntry(UndoManager.UndoType.NormalUndo, undoText);
+        document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, undoText);
         document.Insert(newPlant, InsertionRoofCrease.ParentRoofElement.Foil, undoText);
         document.DocUndoManager.CloseEntry();
 
@@ -613,7 +613,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
         if (modified) document.EnableAllViewMans(true);
       }
       // Ok is returned even when insertion failed and a message was shown or the error was logged.
-      return Result.Ok;
+      return Result.Done;
     }
    }
 }

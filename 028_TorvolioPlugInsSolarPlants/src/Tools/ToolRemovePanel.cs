@@ -64,7 +64,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
     // create the choose tool 
     public ToolRemovePanel
     (Document doc, BFoil foil) 
-      : base(doc, foil, null, null)
+      : base(doc, foil, null, null, default(Tool.ExclusiveMode))
     {
       // Panels lie on sloped roof planes, so picking is not limited to the working plane.
       restrictToWorkingPlane = false;
@@ -177,10 +177,10 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
             SolarPlants.DebugSave(plant);
           }
 
-          return Result.Ok;
+          return Result.Done;
         }
       }
-      return Result.Nothing;
+      return Result.GoOn;
     }
 
     #region private methods

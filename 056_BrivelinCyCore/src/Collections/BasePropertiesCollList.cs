@@ -31,6 +31,8 @@ namespace Torvolio.CyCore.Collections
 		private object tag;
 		[NonSerialized]
 		private object parent;
+		[System.Runtime.Serialization.OptionalField]
+		private ArrayList propertiesBlackBox;
 
 		public BasePropertiesCollList() : this(16) { }
 
@@ -90,6 +92,15 @@ namespace Torvolio.CyCore.Collections
 		{
 			get { return this.tag; }
 			set { this.tag = value; }
+		}
+
+		/// <summary>
+		/// The raw data (byte arrays) of properties this program does not know, which the diagnostics
+		/// plug-in's doc browser lists and clears; null when there are none (no loader fills it yet).
+		/// </summary>
+		public ArrayList PropertiesBlackBox
+		{
+			get { return this.propertiesBlackBox; }
 		}
 
 		/// <summary>

@@ -41,6 +41,8 @@ namespace Torvolio.CyPlugIn
 
 		void CategoryAddTools(CategoryToolsData categoryToolsData, ApplicationRibbonTabs ribbonTab = ApplicationRibbonTabs.None, string ribbonGroupKey = null);
 
+		void CategoryAddTool(Guid categoryID, Guid parentToolID, ImageList toolImages, ToolsData toolData, ApplicationRibbonTabs ribbon = ApplicationRibbonTabs.None, string ribbonGroupKey = null);
+
 		void ToolbarAddTools(ToolbarToolsData toolbarToolsData);
 
 		/// <summary>

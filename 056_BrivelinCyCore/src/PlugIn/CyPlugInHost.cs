@@ -312,6 +312,14 @@ namespace Torvolio.CyCore.PlugIn
 			}
 		}
 
+		public void CategoryAddTool(Guid categoryID, Guid parentToolID, ImageList toolImages, ToolsData toolData, ApplicationRibbonTabs ribbon = ApplicationRibbonTabs.None, string ribbonGroupKey = null)
+		{
+			if (Application.MDIParent != null)
+			{
+				Application.MDIParent.CategoryAddTool(categoryID, parentToolID, toolImages, toolData, ribbon, ribbonGroupKey);
+			}
+		}
+
 		public void AddProjectStartCategorie(ProjectStartCategorie categorie)
 		{
 			DocumentManager.ProjectStartCategorieList.Add(categorie);

@@ -17,8 +17,9 @@ namespace Torvolio.CyCore.PlugIn
 		/// </summary>
 		public enum TypeOfTool
 		{
-			Tool,
-			Button,
+			Button = 1,
+			// the plain tool (the ToolsData default): the Brivelin window takes it with Command, a push button
+			Tool = Button,
 			// the core's name of a push button (its select, delete, close-views and new-view tools); the window builds Button
 			PushButton = Button,
 			StateButton = 3,
@@ -34,6 +35,8 @@ namespace Torvolio.CyCore.PlugIn
 			// one kind under the names its callers give it (the window reads Menu, PopupMenu and PopUpMenu alike)
 			PopupMenu = PopUpMenu,
 			PopUpMenu = 11,
+			// the solar plug-in's ribbon menu of hole tools (handed to RibbonToolAddPopupMenu): a popup menu
+			Exclusive = PopUpMenu,
 			Menu = PopUpMenu,
 			MenuWithSubTools = 13,
 			Submenu,

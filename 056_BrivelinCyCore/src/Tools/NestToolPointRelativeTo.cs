@@ -2,12 +2,14 @@ namespace Torvolio.CyCore.Tools
 {
 	using System;
 	using System.Windows.Forms;
+	using Torvolio.CyCore.Collections;
 	using Torvolio.CyCore.Cursors;
 	using Cursor = Torvolio.CyCore.Cursors.Cursor;
 	using Torvolio.CyGUI;
 	using Torvolio.CyMath;
 	using Torvolio.CyMath.Collections;
 	using Torvolio.CyMath.Geo3D;
+	using Torvolio.PrilaZo.Windows.Forms;
 
 	/// <summary>
 	/// Point construction relative to a reference: the picked point is taken to the nearest of the
@@ -33,9 +35,39 @@ namespace Torvolio.CyCore.Tools
 		/// </summary>
 		public event EventHandler RelativeToolMouseMove;
 
+		/// <summary>
+		/// Asked in a 3D view after each mouse move with the object under the cursor: the
+		/// triangles of the surface the point is to lie on (null: none); the cursor point is put
+		/// where the view ray meets them.
+		/// </summary>
+		public delegate Triangle3List OnSurfaceUnderCursorEventHandler(object sender, EventArgsRelativeTo e);
+
+		public event OnSurfaceUnderCursorEventHandler OnSurfaceUnderCursor;
+
+		/// <summary>
+		/// Raised when the properties given to this tool were changed in its dialog (OK).
+		/// </summary>
+		public event EventHandler OnBasePropertiesChanged;
+
+		private readonly BasePropertiesCollList properties;
+
 		public NestToolPointRelativeTo(Tool tool, Document doc, BFoil foil, string undoText, Cursor cursor)
-			: this(tool, doc, foil, undoText, cursor, null)
+			: this(tool, doc, foil, undoText, cursor, (Poly3Ex)null)
 		{
+		}
+
+		/// <summary>
+		/// The properties of the object the starting tool places are shown and edited as this
+		/// tool's properties.
+		/// </summary>
+		public NestToolPointRelativeTo(Tool tool, Document doc, BFoil foil, string undoText, Cursor cursor, BaseProperties properties)
+			: this(tool, doc, foil, undoText, cursor, (Poly3Ex)null)
+		{
+			if (properties != null)
+			{
+				this.properties = new BasePropertiesCollList();
+				this.properties.Add(properties);
+			}
 		}
 
 		public NestToolPointRelativeTo(Tool tool, Document doc, BFoil foil, string undoText, Cursor cursor, Poly3Ex surface)
@@ -61,6 +93,20 @@ namespace Torvolio.CyCore.Tools
 			{
 				this.referencePlaneMatrix = new Matrix34();
 				this.referencePlaneMatrixInvers = new Matrix34();
+			}
+		}
+
+		public override BasePropertiesCollList Properties
+		{
+			get { return this.properties ?? base.Properties; }
+		}
+
+		public override void OnPropertiesChanged(int caseID, DialogEventArgs e)
+		{
+			base.OnPropertiesChanged(caseID, e);
+			if (e.DialogResult == DialogResult.OK)
+			{
+				this.OnBasePropertiesChanged?.Invoke(this, EventArgs.Empty);
 			}
 		}
 
@@ -113,8 +159,50 @@ namespace Torvolio.CyCore.Tools
 		public override Result OnMouseMove(object sender, MouseEventArgs e, IViewMapGeo viewMap)
 		{
 			Result result = base.OnMouseMove(sender, e, viewMap);
+			if (this.OnSurfaceUnderCursor != null && viewMap is ViewMap3D)
+			{
+				ObjectDetectionArgs args = new ObjectDetectionArgs();
+				args.UpdateHitRadius(viewMap);
+				IBaseObject hit = viewMap.ObjectUnderCursor(this.CurrentPixPoint, args);
+				Triangle3List surface = hit != null ? this.OnSurfaceUnderCursor(this, new EventArgsRelativeTo(hit, this.currentPoint)) : null;
+				Vector3 onSurface = surface != null ? HitSurface(viewMap.GetViewRay(this.CurrentPixPoint), surface) : null;
+				if (onSurface != null && onSurface != this.currentPoint)
+				{
+					this.currentPoint = onSurface;
+					UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+				}
+			}
 			this.RelativeToolMouseMove?.Invoke(viewMap, e);
 			return result;
+		}
+
+		/// <summary>
+		/// The nearest point in front of the ray's origin where the ray meets one of the triangles,
+		/// or null.
+		/// </summary>
+		private static Vector3 HitSurface(Ray ray, Triangle3List triangles)
+		{
+			Vector3 nearest = null;
+			double nearestT = double.MaxValue;
+			foreach (Triangle3 triangle in triangles)
+			{
+				IntersectionResult ir = ray.IntersectsPlane(triangle.GetPlane());
+				if (!ir.IsIntersecting || ir.Distance < 0.0 || ir.Distance >= nearestT)
+				{
+					continue;
+				}
+				Vector3 p = ir.Intersection3;
+				Vector3 n = triangle.Normal;
+				// inside: p lies on the inner side of all three edges
+				if ((triangle.p2 - triangle.p1).CrossProduct(p - triangle.p1).DotProduct(n) >= 0.0
+					&& (triangle.p3 - triangle.p2).CrossProduct(p - triangle.p2).DotProduct(n) >= 0.0
+					&& (triangle.p1 - triangle.p3).CrossProduct(p - triangle.p3).DotProduct(n) >= 0.0)
+				{
+					nearestT = ir.Distance;
+					nearest = p;
+				}
+			}
+			return nearest;
 		}
 
 		protected override Result TransferPoint(Vector3 point)

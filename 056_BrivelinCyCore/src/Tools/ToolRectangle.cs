@@ -46,9 +46,19 @@ namespace Torvolio.CyCore.Tools
 			get { return this.points; }
 		}
 
+		/// <summary>
+		/// The number of points taken; set lower to drop the last points (0: start over).
+		/// </summary>
 		public int Count
 		{
 			get { return this.points.Count; }
+			set
+			{
+				while (this.points.Count > Math.Max(0, value))
+				{
+					this.points.RemoveAt(this.points.Count - 1);
+				}
+			}
 		}
 
 		/// <summary>

@@ -9,7 +9,7 @@ namespace Torvolio.CyCore.Tools
 	/// <summary>
 	/// A tool that takes two points: the first is kept as startPoint, the second ends the tool.
 	/// </summary>
-	public class ToolTwoPoints : Tool
+	public class ToolTwoPoints : Tool, INextPointTool
 	{
 		/// <summary>
 		/// The number of points taken so far.
@@ -21,6 +21,15 @@ namespace Torvolio.CyCore.Tools
 		/// With freezeInput set the tool takes no points (it only shows its cursor).
 		/// </summary>
 		protected bool freezeInput;
+		/// <summary>
+		/// The direction (plan) the input is held to, e.g. a reference line the next point is
+		/// taken along; null while there is none.
+		/// </summary>
+		protected Vector2 inputDirection;
+		/// <summary>
+		/// While set, the cursor is not cleared from the views (e.g. while the next point is typed).
+		/// </summary>
+		protected bool leaveCursor;
 
 		public ToolTwoPoints(Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode)
 			: this(doc, foil, undoText, cursor, exclusiveMode, false)
@@ -39,11 +48,85 @@ namespace Torvolio.CyCore.Tools
 		public int Count
 		{
 			get { return this.count; }
+			set { this.count = value; }
+		}
+
+		public bool FreezeInput
+		{
+			get { return this.freezeInput; }
+		}
+
+		public Vector2 InputDirection
+		{
+			get { return this.inputDirection; }
+		}
+
+		/// <summary>
+		/// Leaves the point construction submenu out of the tool's context menu
+		/// (ToolFlags.NoPointConstruction).
+		/// </summary>
+		protected bool disableCoordinateConstruction
+		{
+			get { return (this.flags & ToolFlags.NoPointConstruction) == ToolFlags.NoPointConstruction; }
+			set { this.flags = value ? this.flags | ToolFlags.NoPointConstruction : this.flags & ~ToolFlags.NoPointConstruction; }
+		}
+
+		/// <summary>
+		/// The last point given; null before the first.
+		/// </summary>
+		public Vector3 PreviousPoint
+		{
+			get { return this.count > 0 && this.points.Count > 0 ? this.points[this.points.Count - 1] : null; }
+		}
+
+		/// <summary>
+		/// The distance (plan) of the cursor from the last point; 0 before the first.
+		/// </summary>
+		public double CurrentDistance
+		{
+			get
+			{
+				Vector3 previous = this.PreviousPoint;
+				if (previous == null || this.currentPoint == null)
+				{
+					return 0.0;
+				}
+				double dx = this.currentPoint.x - previous.x;
+				double dy = this.currentPoint.y - previous.y;
+				return Math.Sqrt(dx * dx + dy * dy);
+			}
+		}
+
+		/// <summary>
+		/// The angle (radians, plan) of the line from the last point to the cursor; 0 before the
+		/// first.
+		/// </summary>
+		public double CurrentAngle
+		{
+			get
+			{
+				Vector3 previous = this.PreviousPoint;
+				if (previous == null || this.currentPoint == null)
+				{
+					return 0.0;
+				}
+				return Math.Atan2(this.currentPoint.y - previous.y, this.currentPoint.x - previous.x);
+			}
+		}
+
+		public override void UpdateAllViews(ViewUpdateReason reason)
+		{
+			if (this.leaveCursor && reason == ViewUpdateReason.ClearCursor)
+			{
+				return;
+			}
+			base.UpdateAllViews(reason);
 		}
 
 		public Vector3 StartPoint
 		{
 			get { return this.startPoint; }
+			set { this.startPoint = value; }
 		}
 
 		/// <summary>

@@ -1,5 +1,5 @@
 using System;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
 namespace MelviZa
 {

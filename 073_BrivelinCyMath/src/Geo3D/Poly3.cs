@@ -1174,6 +1174,34 @@ namespace Torvolio.CyMath.Geo3D
 		}
 
 		/// <summary>
+		/// Moves the edge with the given index parallel to itself by the distance, the side taken
+		/// about the normal of the given plane (the plane the polygon lies in).
+		/// </summary>
+		public bool MoveEdgeParallel(int index, double xy, Plane plane)
+		{
+			return MoveEdgeParallel(index, SideOfPlane(plane) * xy);
+		}
+
+		/// <summary>
+		/// Moves all edges by the distance, the side taken about the normal of the given plane
+		/// (the plane the polygon lies in).
+		/// </summary>
+		public bool MoveEdgesParallel(double xy, Plane plane)
+		{
+			return MoveEdgesParallel(SideOfPlane(plane) * xy);
+		}
+
+		// 1 when the given plane faces the way of the polygon's own plane, else -1.
+		private double SideOfPlane(Plane plane)
+		{
+			if (plane == null)
+			{
+				return 1.0;
+			}
+			return Vector3.DotProduct(GetPolygonPlane().Normal, plane.Normal) < 0.0 ? -1.0 : 1.0;
+		}
+
+		/// <summary>
 		/// moves all the edges in the x-y plane by the given distance in the positive direction
 		/// of the edge normal.
 		/// </summary>

@@ -18,6 +18,20 @@ namespace Infragistics.Win.UltraWinTree
 
     public enum SortType { Default, Ascending }
 
+    /// <summary>The overrides of the node levels: the override of a level is made the first time it is asked for.</summary>
+    public class NodeLevelOverridesCollection : List<Override>
+    {
+        public new Override this[int level]
+        {
+            get
+            {
+                while (Count <= level)
+                    Add(new Override());
+                return base[level];
+            }
+        }
+    }
+
     public class Override
     {
         public SortType Sort { get; set; }
@@ -299,7 +313,7 @@ namespace Infragistics.Win.UltraWinTree
         }
         internal TreeNodeCollection BaseNodes { get { return base.Nodes; } }
         public Override Override { get { return treeOverride; } set { treeOverride = value ?? new Override(); treeOverride.tree = this; UpdateCheckBoxes(); } }
-        public List<Override> NodeLevelOverrides { get; } = new List<Override>();
+        public NodeLevelOverridesCollection NodeLevelOverrides { get; } = new NodeLevelOverridesCollection();
         public Appearance Appearance { get; set; } = new Appearance();
         public NodeConnectorStyle NodeConnectorStyle { get { return ShowLines ? NodeConnectorStyle.Dotted : NodeConnectorStyle.None; } set { ShowLines = value != NodeConnectorStyle.None; } }
         public UIElement UIElement { get { return new TreeUIElement(this); } }

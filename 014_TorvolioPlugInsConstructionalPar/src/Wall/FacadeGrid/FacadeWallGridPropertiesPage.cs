@@ -2,18 +2,14 @@ using System;
 using System.ComponentModel;
 using System.Resources;
 using System.Windows.Forms;
-using Torvolio.CaltaRa.Drawing;
 using Torvolio.CaltaRa.Elements;
-using Torvolio.CaltaRa.Elements.Wall.Facade;
 using Torvolio.CaltaRa.Elements.Wall.FacadeGrid;
 using Torvolio.CaltaRa.Materials;
-using Torvolio.CyCore.Drawing;
 using Torvolio.CyCore.Graphics3D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Controls.ColorSelection;
 using Torvolio.PrilaZo;
 using Torvolio.CaltaRa.Elements.Grids;
-using Torvolio.CyGUI.GradientEditorElements;
 
 
 namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
@@ -148,19 +144,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
             // raise change events that call back here.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             FacadeWallGridProperties data = this.Data as FacadeWallGridProperties;
 
             if (data == null)
             {
-                return UpdateDialogDataResult.Unsuccessful;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             // Stays at FailNoFurtherUpdate if an exception is logged before either branch sets a
             // result.
-            UpdateDialogDataResult result = UpdateDialogDataResult.FailNoFurtherUpdate;
+            UpdateDialogDataResult result = UpdateDialogDataResult.DataInvalid;
 
             this.updatingDialogData = true;
 
@@ -174,7 +170,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
 
                     data.CellColor = this.colColor.Color;
 
-                    result = UpdateDialogDataResult.Success;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
@@ -184,7 +180,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
 
                     // Data-to-dialog reports SuccessNoFurtherUpdate, dialog-to-data reports
                     // Success.
-                    result = UpdateDialogDataResult.SuccessNoFurtherUpdate;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
             }
             catch (Exception ex)

@@ -225,7 +225,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             // layoutPreview
             // 
             layoutPreview.BackColor = System.Drawing.Color.White;
-            layoutPreview.Cursor = Cursors.Hand;
+            layoutPreview.Cursor = System.Windows.Forms.Cursors.Hand;
             resources.ApplyResources(layoutPreview, "layoutPreview");
             layoutPreview.Name = "layoutPreview";
             layoutPreview.LayerSelected += layoutPreview_LayerSelected;

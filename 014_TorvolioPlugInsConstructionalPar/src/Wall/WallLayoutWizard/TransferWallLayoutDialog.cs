@@ -6,12 +6,10 @@ using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CaltaRa.Elements.Layer;
-using Torvolio.CaltaRa.Drawing;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Materials;
 using Torvolio.CaltaRa.Controls.Layer;
 using Torvolio.PrilaZo;
-using Torvolio.PrilaZo.CommandExt;
 using Torvolio.CyMath;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
@@ -320,11 +318,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                         optLayer.Enabled = false;
                         if (sender == optOuter)
                         {
-                            targetType.AdjustmentType = CenterlineAdjustmentType.Outer;
+                            targetType.AdjustmentType = CenterlineAdjustmentType.Outside;
                         }
                         else if (sender == optInner)
                         {
-                            targetType.AdjustmentType = CenterlineAdjustmentType.Inner;
+                            targetType.AdjustmentType = CenterlineAdjustmentType.Inside;
                         }
                         else
                         {
@@ -416,10 +414,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             
             if (optInner.Checked)
             {
-                return CenterlineAdjustmentType.Inner;
+                return CenterlineAdjustmentType.Inside;
             }
 
-            return CenterlineAdjustmentType.Outer;
+            return CenterlineAdjustmentType.Outside;
         }
         #endregion
 

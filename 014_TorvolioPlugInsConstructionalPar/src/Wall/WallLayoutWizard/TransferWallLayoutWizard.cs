@@ -3,9 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using Torvolio.MelvaTix;
-using Torvolio.MelvaTix.AEC2D;
-using Torvolio.MelvaTix.AEC3D;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Wall;
@@ -47,7 +44,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 		/// <summary>
 		/// Includes currently selected walls from the drawing
 		/// </summary>
-		SelectedElements
+		SelectedElements,
+
+		/// <summary>
+		/// No items (nothing is transferred)
+		/// </summary>
+		None
 	}
 	/// <summary>Provides transfering layer changes between wall types</summary>
 	/// CQ 530690 - The form has been updated with new search options, "Current Building Element Types", "Current Story" and "Current Element Type"
@@ -138,9 +140,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 		{
 			// Setting the radio buttons below raises CheckedChanged. This flag stops that from
 			// re-entering the data exchange.
-			if (updatingDialogData) return UpdateDialogDataResult.NoUpdate;
+			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
 			_wallLayoutData = Data as WallLayoutData;
-			if (_wallLayoutData == null) return UpdateDialogDataResult.Fail;
+			if (_wallLayoutData == null) return UpdateDialogDataResult.DataInvalid;
 
 			updatingDialogData = true;
 
@@ -154,7 +156,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 					_optCurrentStory.Checked ? ItemListSearchOptions.CurrentStory :
 					_optCurrentFoil.Checked ? ItemListSearchOptions.CurrentFoil : ItemListSearchOptions.SelectedElements;
 				OnWallTypeChanged();
-				result = UpdateDialogDataResult.DataValid;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -166,7 +168,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 				_optCurrentFoil.Checked = _wallLayoutData.SearchOptions == ItemListSearchOptions.CurrentFoil;
 				_optSelectedElements.Checked = _wallLayoutData.SearchOptions == ItemListSearchOptions.SelectedElements;
 				OnWallTypeChanged();
-				result = UpdateDialogDataResult.UpdateUI;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 			updatingDialogData = false;
 			return result;

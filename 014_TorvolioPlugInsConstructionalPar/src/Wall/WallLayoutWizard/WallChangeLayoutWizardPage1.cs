@@ -166,12 +166,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			// Guards against re-entry caused by setting Checked on the scope options below.
 			if(this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.DataUpdateIgnored;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			if(this.assignedData == null)
 			{
-				return UpdateDialogDataResult.ComputationFailed;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			this.updatingDialogData = true;
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 
 				this.UpdateDataGrid();
 
-				result = UpdateDialogDataResult.ValueSet;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -196,7 +196,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 				this.optCurrentFoil.Checked = this.assignedData.SearchOptions == ItemListSearchOptions.CurrentFoil;
 				this.optSelectedWalls.Checked = this.assignedData.SearchOptions == ItemListSearchOptions.SelectedElements;
 
-				result = UpdateDialogDataResult.DataSyncNecessary;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			this.updatingDialogData = false;

@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			// back into this method.
 			if(this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.DataUpdateIgnored;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			WallChangeLayoutWizardPage1 parentPage = (WallChangeLayoutWizardPage1)this.ParentWizard.WizardPages[0];
@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			// No wall type was picked on page one, so nothing can be read or written.
 			if(this.target == null)
 			{
-				return UpdateDialogDataResult.ValueNotSet;
+				return UpdateDialogDataResult.DataInvalid;
 			}
 
 			this.updatingDialogData = true;
@@ -155,18 +155,18 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			if(updateDialogData)
 			{
 				// Falls through to Outer when none of the other three options is checked.
-				this.target.AdjustmentType = this.optAxis.Checked ? CenterlineAdjustmentType.Axis : this.optInner.Checked ? CenterlineAdjustmentType.Inner : this.optLayer.Checked ? CenterlineAdjustmentType.Layer : CenterlineAdjustmentType.Outer;
+				this.target.AdjustmentType = this.optAxis.Checked ? CenterlineAdjustmentType.Axis : this.optInner.Checked ? CenterlineAdjustmentType.Inside : this.optLayer.Checked ? CenterlineAdjustmentType.Layer : CenterlineAdjustmentType.Outside;
 
-				result = UpdateDialogDataResult.ValueSet;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
 				this.optAxis.Checked = target.AdjustmentType == CenterlineAdjustmentType.Axis;
-				this.optInner.Checked = target.AdjustmentType == CenterlineAdjustmentType.Inner;
+				this.optInner.Checked = target.AdjustmentType == CenterlineAdjustmentType.Inside;
 				this.optLayer.Checked = target.AdjustmentType == CenterlineAdjustmentType.Layer;
-				this.optOuter.Checked = target.AdjustmentType == CenterlineAdjustmentType.Outer;
+				this.optOuter.Checked = target.AdjustmentType == CenterlineAdjustmentType.Outside;
 
-				result = UpdateDialogDataResult.DataSyncNecessary;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 
 			// The flag is only reset on this path; an exception above would leave it set and block

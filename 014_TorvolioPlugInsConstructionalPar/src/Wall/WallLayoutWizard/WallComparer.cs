@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using Torvolio.CaltaRa.Elements;
 using System.Linq;
-using Torvolio.CaltaRa.Elements.BuildingPart;
 using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Wall;
 using System;

@@ -93,14 +93,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         {
 		    ////is in from update dialog Data
 		    if(updatingDialogData)
-			    return UpdateDialogDataResult.NoChanges;
+			    return UpdateDialogDataResult.NoOperation;
 
             ////queried data
             WallLayoutData = Data as WallLayoutData;
             // NoData is returned before the reentrancy flag is set, so the flag never stays true
             // on this path.
             if (WallLayoutData == null)
-                return UpdateDialogDataResult.NoData;
+                return UpdateDialogDataResult.DataInvalid;
 
             // Checking radio buttons below raises CheckedChanged, which leads back here. The flag
             // makes those nested calls return NoChanges.
@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 WallLayoutData.SearchOptions = (ItemListSearchOptions)(rboBuildings.Checked ? 0 : rboCurrentBuilding.Checked ? 1 : rboCurrentStory.Checked ? 2 : rboCurrentFoil.Checked ? 3 : 4);
 
 			    ComputeWallTypesInGrid();
-			    res = UpdateDialogDataResult.Data;
+			    res = UpdateDialogDataResult.DataValidated;
 		    }
 
 		    else
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 rboSelectedWalls.Checked = WallLayoutData.SearchOptions == ItemListSearchOptions.SelectedElements;
 
 			    ComputeWallTypesInGrid();
-			    res = UpdateDialogDataResult.Dialog;
+			    res = UpdateDialogDataResult.DialogUpdated;
 		    }
 
 		    // The flag is reset only on normal return. An exception in ComputeWallTypesInGrid
@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                         rboSelectedWalls.Enabled = false;
                         foreach (IBaseObject loop in Torvolio.CyCore.Application.ActiveDocument.SelectedObjects)
                         {
-                            if (loop is CyAEC.Elements.BaseWall && !(loop is CyAEC.Elements.BaseStripFoundation) && !(loop is CyAEC.Elements.BaseBearer) && loop != WallLayoutData.WallLayoutTypes[0].LayoutProps.Parent)
+                            if (loop is CaltaRa.Elements.BaseWall && !(loop is CaltaRa.Elements.BaseStripFoundation) && !(loop is CaltaRa.Elements.BaseBearer) && loop != WallLayoutData.WallLayoutTypes[0].LayoutProps.Parent)
                             {
                                 rboSelectedWalls.Enabled = true;
                                 break;
@@ -209,7 +209,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             // Widths are shown in the default value of the metric unit, rounded to its decimal
             // places.
             var unit = (Unit)GlobalConfig.Units[1].Clone();
-	        foreach(CyAEC.Elements.BaseLayer layer in WallLayoutData.WallLayoutTypes[index].LayoutProps.Layers)
+	        foreach(CaltaRa.Elements.BaseLayer layer in WallLayoutData.WallLayoutTypes[index].LayoutProps.Layers)
             {
                 dgvLayout.Rows.Add(layer.Name, CyMath.Util.Round(unit.GetDefaultValue(layer.Width), unit.DefaultDescription.DecimalPlaces), Strings.strChange2DRep);
                 ((DataGridViewButtonCell)dgvLayout.Rows[dgvLayout.Rows.Count - 1].Cells[2]).Value = Strings.strChange2DRep;
@@ -253,7 +253,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             // Rebuilds the layer list for the entered row. The current layout and the preview are
             // set inside the loop, so a type with no layers leaves the previous type current.
             dgvLayout.Rows.Clear();
-            foreach (CyAEC.Elements.BaseLayer layer in WallLayoutData.WallLayoutTypes[e.RowIndex].LayoutProps.Layers)
+            foreach (CaltaRa.Elements.BaseLayer layer in WallLayoutData.WallLayoutTypes[e.RowIndex].LayoutProps.Layers)
             {
                 dgvLayout.Rows.Add(layer.Name,(CyMath.Util.Round(unit.GetDefaultValue(layer.Width), unit.DefaultDescription.DecimalPlaces)), Strings.strChange2DRep);
                 ((DataGridViewButtonCell)dgvLayout.Rows[dgvLayout.Rows.Count - 1].Cells[2]).Value = Strings.strChange2DRep;

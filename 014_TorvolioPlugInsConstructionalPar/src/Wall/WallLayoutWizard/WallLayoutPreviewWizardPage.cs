@@ -6,16 +6,11 @@ using System.Windows.Forms;
 
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Wall;
-using Torvolio.CaltaRa.Operators;
 using Torvolio.CyCore;
-using Torvolio.CyCore.CustomViewManipulation;
 using Torvolio.CyCore.V2D;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
-using Torvolio.CyMath.MixedSpace;
-using Torvolio.CyMath.NonUniform;
 using Torvolio.CyVisu;
-using Torvolio.CyVisu.Common;
 
 using Infragistics.Win.UltraWinDataSource;
 using Infragistics.Win.UltraWinGrid;
@@ -68,13 +63,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             }
 
             _sourceViewMap.ProcessDialogKey(e.KeyData);
-            _sourceViewMap.UpdateView(ViewUpdateReason.Resize, _sourceViewMap);
+            _sourceViewMap.UpdateView(ViewUpdateReason.InvalidateView, _sourceViewMap);
         }
 
         private void EventMouseWheel(object sender, MouseEventArgs e)
         {
             _sourceViewMap?.OnMouseWheel(sender, e);
-            _sourceViewMap?.UpdateView(ViewUpdateReason.Zoom, _sourceViewMap);
+            _sourceViewMap?.UpdateView(ViewUpdateReason.InvalidateView, _sourceViewMap);
         }
 
         private void EventMouseMove(object sender, MouseEventArgs e)

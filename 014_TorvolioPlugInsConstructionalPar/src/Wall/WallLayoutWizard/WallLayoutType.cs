@@ -14,7 +14,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 	using Torvolio.CyGUI.Base;
 	using Torvolio.CyMath;
 	using Torvolio.PrilaZo;
-	using Torvolio.PrilaZo.Extensions;
 
 	public class WallLayoutType : ICloneable
 	{

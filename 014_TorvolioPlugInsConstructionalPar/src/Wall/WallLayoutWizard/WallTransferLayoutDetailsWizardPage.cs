@@ -126,12 +126,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         {
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
             }
 
             if (_layout == null)
             {
-                return UpdateDialogDataResult.Cancel;
+                return UpdateDialogDataResult.DataInvalid;
             }
 
             updatingDialogData = true;
@@ -145,25 +145,25 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 {
                     if (grpAdjustment.Enabled)
                     {
-                        targetWall.AdjustmentType = optLayer.Checked ? CenterlineAdjustmentType.Adhere
-                            : optAxis.Checked ? CenterlineAdjustmentType.Center
-                                : optInner.Checked ? CenterlineAdjustmentType.Outer
-                                : CenterlineAdjustmentType.Inner;
+                        targetWall.AdjustmentType = optLayer.Checked ? CenterlineAdjustmentType.Layer
+                            : optAxis.Checked ? CenterlineAdjustmentType.Axis
+                                : optInner.Checked ? CenterlineAdjustmentType.Outside
+                                : CenterlineAdjustmentType.Inside;
                     }
 
-                    result = UpdateDialogDataResult.SuccessAndStop;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
                     if (grpAdjustment.Enabled)
                     {
-                        optAxis.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Center;
-                        optLayer.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Adhere;
-                        optInner.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Outer;
-                        optOuter.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Inner;
+                        optAxis.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Axis;
+                        optLayer.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Layer;
+                        optInner.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Outside;
+                        optOuter.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Inside;
                     }
 
-                    result = UpdateDialogDataResult.Success;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
             }
             finally

@@ -8,7 +8,6 @@ using Torvolio.CaltaRa.Elements.Layer;
 using Torvolio.CaltaRa.Elements.Wall;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Document;
 using Torvolio.CyGUI.Base;
 using Torvolio.CyMath;
 using Torvolio.PrilaZo;
@@ -113,12 +112,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.Success;
+                return UpdateDialogDataResult.DataValidated;
 
             wallLayoutData = Data as TransferWallLayoutData;
 
             if (wallLayoutData == null)
-                return UpdateDialogDataResult.Failed;
+                return UpdateDialogDataResult.DataInvalid;
 
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -132,7 +131,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                         optCurrentFoil.Checked ? ItemListSearchOptions.CurrentFoil :
                         ItemListSearchOptions.SelectedElements;
                 fillDgv();
-                result = UpdateDialogDataResult.TransferredDataFromControls;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -143,7 +142,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 optCurrentFoil.Checked = wallLayoutData.SearchOptions == ItemListSearchOptions.CurrentFoil;
                 optSelectedWalls.Checked = wallLayoutData.SearchOptions == ItemListSearchOptions.SelectedElements;
                 fillDgv();
-                result = UpdateDialogDataResult.TransferredDataToControls;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
             updatingDialogData = false;
             return result;

@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors
 			}
 			else
 			{
-				drawFlags = CursorDrawingFlags.Nothing;
+				drawFlags = CursorDrawingFlags.None;
 			}
 		}
 		#endregion
@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors
 
 			// The old geometry is cleared before this check, so a cursor without the crosswire
 			// flag leaves nothing behind.
-			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.Crosswire))
+			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCrosswire3D))
 			{
 				return;
 			}

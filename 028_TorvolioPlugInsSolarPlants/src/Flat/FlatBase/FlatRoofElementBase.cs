@@ -90,7 +90,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.FlatBase
 					double _xMove = 0.0;
 					double _yMove = 0.0;
 					// Fields whose text offset cannot be computed get no label.
-					if ( false == SolarPlants.gp( g, areaProps.Font, areaProps.TextData, modNrString, ref _xMove, ref _yMove ) )
+					if ( false == SolarPlants.RetrieveTextBox( g, areaProps.Font, areaProps.TextData, modNrString, ref _xMove, ref _yMove ) )
 					{
 						continue;
 					}

@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.OK:
+				case DialogChangeReason.FinishingDialog:
 				{
 					// OK rebuilds the solid geometry and replaces the visualization node, while
 					// Apply only refreshes the existing one.
@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 					visualizationObject = this.CreateVisualizationObject();
 					break;
 				}
-				case DialogChangeReason.Apply:
+				case DialogChangeReason.ApplyData:
 				{
 					UpdateVisualizationObject();
 					break;
@@ -192,7 +192,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 			SolarModulRowProperties rowProps = RowProps;
 
 			if (rowProps != null &&
-				FlagSet.AnyFlagsSet(modification, Modifications.Contour | Modifications.Movable | Modifications.Deletable))
+				FlagSet.AnyFlagsSet(modification, Modifications.Contour | Modifications.Movable | Modifications.Delete))
 			{
 				// Moving, reshaping and deleting are kept in the plane of the row outline.
 				return new Torvolio.CyCore.Tools.ToolConstraintPlane(rowProps.Contour.GetPolygonPlane());
@@ -440,7 +440,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 					// The dialog page is filled from the grid so it shows the current common
 					// distance and the list of row distances.
 					RowProps.UseCommonRowDistance = gridFlex.UseCommonRowDistance;
-					RowProps.DialogDistanceList = gridFlex.GetDistanceList();
+					RowProps.DialogDistanceList = gridFlex.GetDialogDistanceList();
 				}
 			}
 
@@ -613,7 +613,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 			if (flex == null) return;
 
 			// load visu templates
-			SolarPlants.CheckAndLoad2DVisualizationResources();
+			SolarPlants.EnsurePPOObjects();
 
 			// The 2D symbols are rebuilt together with the 3D children so that both always show
 			// the same fields and nodes.
@@ -639,10 +639,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 					Vector2 gfPoint = flex.GetGridFieldPoint(col, row);
 					ISceneNode modNode =
 						areaProps.ModuleType.EndsWith("BL")
-							? (ISceneNode)SolarPlants.assembly_module_blue.Clone()
-							: (ISceneNode) SolarPlants.assembly_module.Clone();
+							? (ISceneNode)SolarPlants.solarModuleBL.Clone()
+							: (ISceneNode) SolarPlants.solarModule.Clone();
 
-					var repl = (V2DObjectList) SolarPlants.moduleRepresentation2D.Clone();
+					var repl = (V2DObjectList) SolarPlants.solarModuleV2.Clone();
 
 					if (m != null)
 					{
@@ -655,7 +655,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 					// Lifting by half the box height puts the module's underside on the local
 					// plane, assuming the template is centred on its origin.
 					modNode.LocalTransform.Move(gfPoint.x, gfPoint.y, 0.5 * modNode.WorldBounds.BoxHeight);
-					repl.Translate(gfPoint.x, gfPoint.y);
+					repl.Translate(new Vector2(gfPoint.x, gfPoint.y));
 
 					foreach (Torvolio.CyCore.V2D.V2DObject v2dObj in repl)
 					{
@@ -682,8 +682,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 				if (flex.Nodes[col, row].PlaceAnyTray)
 				{
 					Vector2 gnPoint = flex.GetGridNodePoint(col, row);
-					ISceneNode trayNode = (ISceneNode) SolarPlants.assembly_tray.Clone();
-					var repl = (V2DObjectList) SolarPlants.trayRepresentation2D.Clone();
+					ISceneNode trayNode = (ISceneNode) SolarPlants.solarTray.Clone();
+					var repl = (V2DObjectList) SolarPlants.solarTrayV2.Clone();
 
 					double dx = 0.0;
 					double dy = 0.0;
@@ -701,7 +701,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 					if( !Util.NearZero(dx) || !Util.NearZero(dy) )
 					{
 						trayNode.LocalTransform.Move(dx, dy, 0.0);
-						repl.Translate(dx, dy);
+						repl.Translate(new Vector2(dx, dy));
 					}
 
 					if (m != null)
@@ -711,7 +711,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 					}
 
 					trayNode.LocalTransform.Move(gnPoint.x, gnPoint.y, 0.5*trayNode.WorldBounds.BoxHeight);
-					repl.Translate(gnPoint.x, gnPoint.y);
+					repl.Translate(new Vector2(gnPoint.x, gnPoint.y));
 
 					visualizationObject.AddChild(trayNode);
 					replacement2D.AddRange(repl);

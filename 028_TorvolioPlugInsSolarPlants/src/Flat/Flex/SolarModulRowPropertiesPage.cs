@@ -53,11 +53,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 
                 // The distance list is taken from the first other page whose area uses a GridFlex
                 // layout; otherwise the existing list is kept.
-                foreach (var node in this.PageNode.DialogPageContainer.PageNodes)
+                foreach (CyPageNode node in this.PageNode.DialogPageContainer.PageNodes)
                     if (this != node.DialogPage && node.DialogPage.Data is SolarAreaProperties areaProperties)
                         if (areaProperties.Grid is GridFlex layout)
                         {
-                            properties.DialogDistanceList = layout.GetCacheRowDistances();
+                            properties.DialogDistanceList = layout.GetDialogDistanceList();
                             break;
                         }
 
@@ -127,13 +127,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
             // Guards against re-entry, since setting control values raises change events that call
             // back here.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.Idle;
+                return UpdateDialogDataResult.NoOperation;
 
             var properties = this.Data as SolarModulRowProperties;
             if (properties == null)
-                return UpdateDialogDataResult.NoProperties;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
-            var result = UpdateDialogDataResult.Failed;
+            var result = UpdateDialogDataResult.DataInvalid;
 
             this.updatingDialogData = true;
 
@@ -144,13 +144,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
                     properties.DistanceToNext = this.numRowDistance.Value;
                     properties.UseCommonRowDistance = this.chkDistanceForAll.Checked;
                     this.setShadowDistAutoState();
-                    result = UpdateDialogDataResult.DialogPageChanged;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
                 else
                 {
                     this.numRowDistance.Value = properties.DistanceToNext;
                     this.chkDistanceForAll.Checked = properties.UseCommonRowDistance;
-                    result = UpdateDialogDataResult.DataUpdated_WOActualizingDialogData;
+                    result = UpdateDialogDataResult.DialogUpdated;
                 }
 
                 var selIndex = this.cboSelDistance.SelectedIndex;
@@ -304,7 +304,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
             resources.ApplyResources(this.numRowDistance, "numRowDistance");
             this.numRowDistance.MaxValue = 10000;
             this.numRowDistance.Name = "numRowDistance";
-            this.numRowDistance.ValueType = CyGUI.Controls.NumericValueType.Double;
+            this.numRowDistance.ValueType = CyGUI.Controls.NumericValueType.Common;
             // 
             // lbRowDistance
             // 

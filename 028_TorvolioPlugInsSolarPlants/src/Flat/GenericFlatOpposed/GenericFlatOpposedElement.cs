@@ -79,7 +79,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
         default:
         case TypeNameCase.Singular: return Strings.strGenericFlatRoofSingular;
         case TypeNameCase.Plural: return Strings.strGenericFlatRoofPlural;
-        case TypeNameCase.Dative: return Strings.strGenericFlatRoofGenitive;
+        case TypeNameCase.Genitive: return Strings.strGenericFlatRoofGenitive;
       }
     }
     /// <summary>
@@ -205,7 +205,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
       // rotLength is half the module depth, or half its width in landscape, where the module is
       // turned 90 degrees about z.
       double rotLength = rotM.WorldBounds.BoxDepth * 0.5;
-      if (solarProp.ModuleOrientation == GenericFlatModuleOrientation.Landscape)
+      if (solarProp.ModuleOrientation == eModulOrientation.horizontal)
       {
         horizAngle = Math.PI / 2.0;
         rotLength = rotM.WorldBounds.BoxWidth * 0.5;

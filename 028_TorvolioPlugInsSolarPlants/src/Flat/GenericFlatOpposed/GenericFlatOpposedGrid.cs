@@ -76,7 +76,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 
       if (((object)source) == ((object)this))
         return;
-      source.CopyGridValuesTo(this, false);
+      source.CopyValuesTo(this, false);
     }    
     #endregion
     #region Module und Plantstat

@@ -533,7 +533,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			{
 				case eProfileMountingType.horizontal:
 					return ProfileFileH;
-				case eProfileMountingType.lengthwise:
+				case eProfileMountingType.vertical:
 					// Only horizontal mounting has a profile, so lengthwise returns null like
 					// unknown values.
 					return null;
@@ -832,7 +832,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			{	
 				// Existing files under a profile default folder are stored relative to it. Other
 				// existing files stay absolute.
-				IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.CategoryPlantProfile];
+				IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.Profiles];
 				if (category != null)
 					modifiedPath		=  category.DefaultPaths.GetRelativePath(filePath) ?? filePath;
 				else
@@ -853,7 +853,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 		internal static string GetAbsolutePath(string filePath)
 		{
 			// Without a profile category, the path is returned unchanged.
-			IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.CategoryPlantProfile];
+			IFileTypeCategory category =  IOManager.IOCategories[AECCategoryType.Profiles];
 			if (category != null)
 				return category.DefaultPaths.GetAbsolutePath(filePath);
 
@@ -919,7 +919,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			  // The field size object must exist before the module block writes x and y into it.
 			  createField();
 
-			  IFileTypeCategory cat = IOManager.IOCategories[AECCategoryType.CategoryPlantProfile];
+			  IFileTypeCategory cat = IOManager.IOCategories[AECCategoryType.Profiles];
 			  if (cat == null)
 				 return;
 			  if (cat.IORegister == null)

@@ -287,11 +287,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             // into this method; without the guard those calls would overwrite data with
             // half-updated control values.
             if (updatingDialogData)
-                return UpdateDialogDataResult.Error_AlreadyUpdating;
+                return UpdateDialogDataResult.NoOperation;
 
             GenericFlatOpposedProperties data = Data as GenericFlatOpposedProperties;
             if (data == null)
-                return UpdateDialogDataResult.Error_GetDialogDataFailed;
+                return UpdateDialogDataResult.DataInvalid;
 
             // Every path after this point must reach the reset below, because the handlers return
             // early while the flag is set. An exception thrown here leaves the flag set and
@@ -344,7 +344,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                         data.EndClampId = comboitem.Identifier;
                 }
                 #endregion
-                result = UpdateDialogDataResult.OK_DataChanged;
+                result = UpdateDialogDataResult.DataValidated;
             }
             else
             {
@@ -385,7 +385,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 numProjHeight.Value = data.ModulProjectionHeight;
 
                 FillClampComboboxes(false);
-                result = UpdateDialogDataResult.OK_DataNotChanged;
+                result = UpdateDialogDataResult.DialogUpdated;
             }
 
             // Done on both directions so the editor states always follow the current data after
@@ -425,7 +425,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             FillProfilComoboList();
             // The stand is rebuilt before the page refresh so the displayed values reflect the new
             // stand.
-            prop.CreateStand();
+            prop.readSetup();
             UpdateDialogData(false);
             OnDialogPageChanged(this, null);
         }
@@ -464,7 +464,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                         prop.StandFile = "259_588_30.cyg";
                     break;
             }
-            prop.CreateStand();
+            prop.readSetup();
             UpdateDialogData(false);
             OnDialogPageChanged(this, null);
             if (prop.ShadowDistAuto)
@@ -502,7 +502,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 }
                 // The stand is rebuilt before ModuleOrientation is updated, so CreateStand still
                 // sees the previous orientation together with the new stand file.
-                prop.CreateStand();
+                prop.readSetup();
                 prop.ModuleOrientation = (FlatBase.eModulOrientation)cboMounting.SelectedIndex;
                 UpdateDialogData(false);
                 // Refilled after the orientation is stored, because both lists branch on it.
@@ -542,7 +542,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
            
             // The stand and the page are rebuilt before SolarModule is read, so SolarModule refers
             // to the newly selected file.
-            prop.CreateStand();
+            prop.readSetup();
             UpdateDialogData(false);
             if (prop.SolarModule != null)
             {
@@ -758,7 +758,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             // 
             // cboFile
             // 
-            this.cboFile.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.ProductsAsm;
+            this.cboFile.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
             this.cboFile.DisplayFilter = null;
             resources.ApplyResources(this.cboFile, "catalogFileSelector");
             this.cboFile.Name = "catalogFileSelector";
@@ -781,7 +781,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             resources.ApplyResources(this.numPeakPower, "numPeakPower");
             this.numPeakPower.MaxValue = 10000;
             this.numPeakPower.Name = "numPeakPower";
-            this.numPeakPower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PowerShort;
+            this.numPeakPower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Power;
             // 
             // lblDepth
             // 

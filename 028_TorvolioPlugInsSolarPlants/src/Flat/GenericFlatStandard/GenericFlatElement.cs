@@ -256,8 +256,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 double y2 = array[1].p1.y;
                 double x = array[0].p1.x;
                 // Module extent along and across the row swaps with orientation.
-                double num9 = (genericFlatProperties.ModuleOrientation == ModuleOrientation.Vertical) ? panelProperties.Height : panelProperties.Width;
-                double num10 = (genericFlatProperties.ModuleOrientation == ModuleOrientation.Vertical) ? panelProperties.Width : panelProperties.Height;
+                double num9 = (genericFlatProperties.ModuleOrientation == eModulOrientation.vertical) ? panelProperties.Height : panelProperties.Width;
+                double num10 = (genericFlatProperties.ModuleOrientation == eModulOrientation.vertical) ? panelProperties.Width : panelProperties.Height;
                 // One stand pair per full field width; the small tolerance keeps the last field
                 // when rounding leaves length just under SizeX. For example, 3 fields of width 1.0
                 // with length 2.999995 still give three passes.
@@ -370,7 +370,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 Torvolio.CyMath.Matrix4.RotationZ(1.5707963267948966);
             }
             double num13 = 0.0;
-            if (genericFlatProperties.ModuleOrientation == ModuleOrientation.Vertical)
+            if (genericFlatProperties.ModuleOrientation == eModulOrientation.vertical)
                 num13 = 1.5707963267948966;
             // Old-version modules sit at mid stand height; new-version ones are raised to the top
             // of StandHeight1 plus half the panel depth.
@@ -406,7 +406,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 {
                     // Tilt pivot is the module centre, with width and height swapped for vertical
                     // orientation.
-                    Vector3 rayOrigin = new Vector3(genericFlatProperties.ModuleOrientation == ModuleOrientation.Vertical ? panelProperties.Width / 2.0 : panelProperties.Height / 2.0, genericFlatProperties.ModuleOrientation == ModuleOrientation.Vertical ? panelProperties.Height / 2.0 : panelProperties.Width / 2.0, 0.0);
+                    Vector3 rayOrigin = new Vector3(genericFlatProperties.ModuleOrientation == eModulOrientation.vertical ? panelProperties.Width / 2.0 : panelProperties.Height / 2.0, genericFlatProperties.ModuleOrientation == eModulOrientation.vertical ? panelProperties.Height / 2.0 : panelProperties.Width / 2.0, 0.0);
                     solarModule.TransformControl.MoveBy(new Torvolio.CyMath.Vector3(0.0, 0.0, panelProperties.Depth / 2));
                     solarModule.TransformControl.Rotate(rayOrigin, Torvolio.CyMath.Vector3.unitX, -Torvolio.CyMath.Util.DegreesToRadians(genericFlatProperties.ModuleSlope) - genericFlatProperties.ParentSlope);
                     solarModule.TransformControl.MoveBy(gridFieldPoint.x, gridFieldPoint.y, 0.0);

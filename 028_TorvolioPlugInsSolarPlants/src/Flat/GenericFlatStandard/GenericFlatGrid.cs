@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             {
                 return;
             }
-            source.ApplyValuesTo(this, false);
+            source.CopyValuesTo(this, false);
         }
 
         public override void OnDeserialization(object sender)

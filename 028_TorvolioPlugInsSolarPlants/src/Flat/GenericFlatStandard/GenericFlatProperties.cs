@@ -399,7 +399,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
         public string GetProfileFile(eProfileMountingType direction)
         {
             // Only the standard mounting type has a profile.
-            if (direction != eProfileMountingType.Standard)
+            if (direction != eProfileMountingType.horizontal)
                 return null;
 
             return ProfileFileH;
@@ -580,7 +580,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             }
             else if (File.Exists(fileName))
             {
-                IFileTypeCategory profileExtCateg = IOManager.IOCategories[AECCategoryType.ProfileCategory];
+                IFileTypeCategory profileExtCateg = IOManager.IOCategories[AECCategoryType.Profiles];
                 if (profileExtCateg != null)
                     profileFile = profileExtCateg.DefaultPaths.GetRelativePath(fileName) ??
                                   fileName;
@@ -593,7 +593,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
         internal static string GetFullProfileFileName(string filename)
         {
-            var profileCateg = IOManager.IOCategories[AECCategoryType.ProfileCategory];
+            var profileCateg = IOManager.IOCategories[AECCategoryType.Profiles];
             if (profileCateg != null)
                 return profileCateg.DefaultPaths.GetAbsolutePath(filename);
 
@@ -654,7 +654,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
             {
                 CalcStandDistance();
 
-                IFileTypeCategory profileCateg = IOManager.IOCategories[AECCategoryType.ProfileCategory];
+                IFileTypeCategory profileCateg = IOManager.IOCategories[AECCategoryType.Profiles];
                 if (profileCateg == null || profileCateg.IORegister == null) return;
 
                 ProfileLoader loader = 

@@ -279,7 +279,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			}
 
 			// prop is used here even if the cast above gave null.
-			prop.ReLoadModule(false);
+			prop.CalcStandDistance(false);
 			this.SetComboBoxOrientationData();
 			this.SetComboBoxStandData();
 			this.SetComboBoxProfilData();
@@ -302,11 +302,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 		protected override UpdateDialogDataResult UpdateDialogData( bool updateDialogData )
 		{
 			if( updatingDialogData )
-				return UpdateDialogDataResult.unchanged; 
+				return UpdateDialogDataResult.NoOperation; 
 
 			GenericFlatProperties prop = this.Data as GenericFlatProperties;
 			if( prop == null )
-				return UpdateDialogDataResult.incompatibleObject;
+				return UpdateDialogDataResult.DataTypeInvalid;
 
 			// The flag is set only after both early returns, so an incompatible object never
 			// leaves it set. It is cleared again at the end without a try/finally, so an exception
@@ -320,7 +320,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 				// Заполнение => Объект свойств
 				//-------------------------------------------------------------------------
 
-				SolarAreaProperties p = (from r in this.Data.DialogDataObjects
+				SolarAreaProperties p = (from object r in this.Data.DialogDataObjects
 										 where r is SolarAreaProperties
 										 select r)
 										.FirstOrDefault() as SolarAreaProperties;
@@ -337,7 +337,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
 				prop.ModuleDistance = numDistanceBetween.Value;
 				// The editor holds the slope in radians, and prop stores it in degrees.
-				prop.ModuleSlope = numModuleSlope.Value.RadiansToDegrees();
+				prop.ModuleSlope = Util.RadiansToDegrees(numModuleSlope.Value);
 
 				string name = Path.GetFileNameWithoutExtension(prop.ModuleFile);
 				ModuleArticle art = PartsListHandler.Panels.Find( ae => ae.ArticleName == name );
@@ -363,7 +363,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 						prop.EndClampId = clmp.Identifier;
 				}
 
-				result = UpdateDialogDataResult.updated;
+				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
@@ -380,7 +380,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 					this.cBStandBetweenModul.Enabled = true;
 
 
-				SolarAreaProperties p = (from r in this.Data.DialogDataObjects
+				SolarAreaProperties p = (from object r in this.Data.DialogDataObjects
 										 where r is SolarAreaProperties
 										 select r)
 										.FirstOrDefault() as SolarAreaProperties;
@@ -400,18 +400,18 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 				catalogFileSelector.File = prop.ObjectFile;
 				numPeakPower.Value = prop.PeakPower;
 				numProjHeight.Value = prop.ModulProjectionHeight;
-				numModuleSlope.Value = prop.ModuleSlope.DegreesToRadians();
+				numModuleSlope.Value = Util.DegreesToRadians(prop.ModuleSlope);
 
 				SetClampComobox(false);
 
-				result = UpdateDialogDataResult.loaded;
+				result = UpdateDialogDataResult.DialogUpdated;
 			}
 
 			numDistanceBetween.Editable = true;
 			numStandDistance.Editable = !prop.StandOnTheEnds;
 
-			lblPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarPanel);
-			numPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarPanel);
+			lblPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule);
+			numPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule);
 
 			if (prop.PdfChunk != btnPDF.PdfChunk)
 				btnPDF.PdfChunk = prop.PdfChunk;
@@ -447,7 +447,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			// The profile list and the module are rebuilt before the UI is reloaded, so the reload
 			// shows the geometry for the new stand mode.
 			this.SetComboBoxProfilData();
-			prop.ReLoadModule(false);
+			prop.CalcStandDistance(false);
 
 			UpdateDialogData( false );
 			OnDialogPageChanged( this, null );
@@ -481,7 +481,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 					break;
 			}
 
-			prop.ReLoadModule(false);
+			prop.CalcStandDistance(false);
 			UpdateDialogData( false );
 			OnDialogPageChanged( this, null );
 
@@ -521,7 +521,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 				// stays as it was, and the comparison above keeps differing.
 				if (prop.IsNewVersion) prop.ModuleOrientation = (Flat.FlatBase.eModulOrientation)this.cboMounting.SelectedIndex;
 
-				prop.ReLoadModule(false);
+				prop.CalcStandDistance(false);
 				UpdateDialogData( false );
 				SetComboBoxStandData();
 				this.SetComboBoxProfilData();
@@ -549,7 +549,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			// data and article sizes from that node.
 			ISceneNode newObject = prop.SolarModule;
 
-			prop.ReLoadModule(true);
+			prop.CalcStandDistance(true);
 			UpdateDialogData( false );
 
 			if (newObject != null)
@@ -580,7 +580,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 				}
 
 				numPeakPower.Value = prop.PeakPower;
-				(this.Data as CyAEC.Elements.RoofPanels.BaseSolarPanelProperties).UpdateObjectFileInfoFromSceneNode(newObject);
+				(this.Data as Torvolio.CaltaRa.Elements.RoofPanels.BaseSolarPanelProperties).UpdateObjectFileInfoFromSceneNode(newObject);
 			}
 
 			OnDialogPageChanged( this, null );

@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
       if (((object)source) == ((object)this))
         return;
-      source.CopyGridValuesTo(this, false);
+      source.CopyValuesTo(this, false);
     }
     #endregion
     #region Module und Modul-Tech-Werte     

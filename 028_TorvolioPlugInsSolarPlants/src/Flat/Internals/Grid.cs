@@ -1592,7 +1592,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             GridDirVert dirVert = GetVertDirection(sourceIdx.Index1, destIdx.Index1);
 
 
-            Line2 line = new Line2(sourceInside, destInside);
+            Line2 line = new Line2(new Vector2(sourceInside), new Vector2(destInside));
 
 
             int i = 0;
@@ -2131,7 +2131,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             {
                 // Contour 0 is the outer boundary. Any further contours are cut-outs, and Compute
                 // relies on this order.
-                contour.Contours.Add(new Poly2(poly3, Util.AxisType.xy));
+                contour.Contours.Add(new Poly2(poly3, Util.AxisType.XY));
 
             }
 

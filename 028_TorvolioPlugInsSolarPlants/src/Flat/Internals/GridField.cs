@@ -151,7 +151,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool IgnoreField
         {
             get {
-                return props.AllFlagsSet(GridFieldFlags.IgnoreField);
+                return FlagSet.AllFlagsSet(props, GridFieldFlags.IgnoreField);
             }
             set {
                 // The flags are edited through an int copy because FlagSet works on int
@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool PlaceModule
         {
             get {
-                return result.AllFlagsSet(GridFieldResultFlags.PlaceModule);
+                return FlagSet.AllFlagsSet(result, GridFieldResultFlags.PlaceModule);
             }
             set {
                 int r = (int)result;

@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool PlaceTray
         {
             get {
-                return result.AllFlagsSet(GridNodeResultFlags.PlaceTray);
+                return FlagSet.AllFlagsSet(result, GridNodeResultFlags.PlaceTray);
             }
             set {
                 int r = (int)result;
@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool PlaceEndTrayAtStart
         {
             get {
-                return result.AllFlagsSet(GridNodeResultFlags.PlaceEndTrayAtStart);
+                return FlagSet.AllFlagsSet(result, GridNodeResultFlags.PlaceEndTrayAtStart);
             }
             set {
                 int r = (int)result;
@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool PlaceEndTrayAtEnd
         {
             get {
-                return result.AllFlagsSet(GridNodeResultFlags.PlaceEndTrayAtEnd);
+                return FlagSet.AllFlagsSet(result, GridNodeResultFlags.PlaceEndTrayAtEnd);
             }
             set {
                 int r = (int)result;
@@ -146,14 +146,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool PlaceAnyTray
         {
             get {
-                return (PlaceProfile == false) && result.AnyFlagsSet(GridNodeResultFlags.PlaceTray | GridNodeResultFlags.PlaceEndTrayAtStart | GridNodeResultFlags.PlaceEndTrayAtEnd);
+                return (PlaceProfile == false) && FlagSet.AnyFlagsSet(result, GridNodeResultFlags.PlaceTray | GridNodeResultFlags.PlaceEndTrayAtStart | GridNodeResultFlags.PlaceEndTrayAtEnd);
             }
         }
 
         public bool MoveTrayLeft
         {
             get {
-                return result.AllFlagsSet(GridNodeResultFlags.MoveTrayLeft);
+                return FlagSet.AllFlagsSet(result, GridNodeResultFlags.MoveTrayLeft);
             }
             set {
                 int r = (int)result;
@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool MoveTrayRight
         {
             get {
-                return result.AllFlagsSet(GridNodeResultFlags.MoveTrayRight);
+                return FlagSet.AllFlagsSet(result, GridNodeResultFlags.MoveTrayRight);
             }
             set {
                 int r = (int)result;
@@ -187,14 +187,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         public bool PlaceEndTray
         {
             get {
-                return result.AnyFlagsSet(GridNodeResultFlags.PlaceEndTrayAtStart | GridNodeResultFlags.PlaceEndTrayAtEnd);
+                return FlagSet.AnyFlagsSet(result, GridNodeResultFlags.PlaceEndTrayAtStart | GridNodeResultFlags.PlaceEndTrayAtEnd);
             }
         }
 
         public bool PlaceProfile
         {
             get {
-                return result.AllFlagsSet(GridNodeResultFlags.PlaceProfile);
+                return FlagSet.AllFlagsSet(result, GridNodeResultFlags.PlaceProfile);
             }
             set {
                 int r = (int)result;

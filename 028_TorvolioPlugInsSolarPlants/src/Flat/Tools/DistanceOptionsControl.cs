@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         /// </summary>
         private void btnDefault_Click(object sender, EventArgs e)
         {
-            string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Properties, ParentPolyAreaTool.AreaProps);
+            string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.DefaultDialogData, ParentPolyAreaTool.AreaProps);
             CyConfigCategory category = GlobalConfig.Categories[categoryName, true];
             if (category != null)
             {
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             value.ApplyResources(numDistance, "numDistance");
             numDistance.MinValue = (-100.0);
             numDistance.Name = "numDistance";
-            numDistance.ValueType = NumericValueType.LengthSpecial;
+            numDistance.ValueType = NumericValueType.Length;
             numDistance.ValueChanging += new EventHandler(numDistance_ValueChanging);
             numDistance.ValueChanged += new EventHandler(numDistance_ValueChanged);
 

@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaHolePolygon(Document doc, BFoil foil)
-            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Success, PolyType.Line)
+            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Exclusive, PolyType.Polyline)
         {
             // The hole follows the plane of the area's contour, which is set in OnDataReceived,
             // and not the working plane.
@@ -45,11 +45,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 // If the cut fails, the drawn points are cleared and the tool stays active so the
                 // user can draw again. NextTool is returned only after a change was applied.
                 if (TryAreaChange())
-                    return Result.NextTool;
+                    return Result.Done;
                 else
                 {
                     Poly.Points.Clear();
-                    return Result.Success;
+                    return Result.GoOn;
                 }
             }
             return res;
@@ -59,19 +59,19 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         {
             // A polygon counts as finished only if the base tool reports NextTool and the polygon
             // is also valid. Any other case keeps collecting points.
-            if (base.TransferPoint(point) == Result.NextTool && Poly.IsValid)
+            if (base.TransferPoint(point) == Result.Done && Poly.IsValid)
             {
                 if (TryAreaChange())
-                    return Result.NextTool;
+                    return Result.Done;
                 else
                 {
                     Poly.Points.Clear();
-                    return Result.Success;
+                    return Result.GoOn;
                 }
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
-            return Result.Success;
+            return Result.GoOn;
         }
 
         public override void OnDataReceived(Result result)
@@ -99,14 +99,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result res = base.OnKeyDown(sender, e, viewMap);
-            if (res == Result.NextTool)
+            if (res == Result.Done)
             {
                 if (TryAreaChange())
-                    return Result.NextTool;
+                    return Result.Done;
                 else
                 {
                     Poly.Points.Clear();
-                    return Result.Success;
+                    return Result.GoOn;
                 }
             }
             return res;
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             Poly3Ex poly3Ex = new Poly3Ex(mArea.Props.Contour);
             // poly3Ex is a working copy of the contour. The area is changed only after TryCut
             // succeeds.
-            if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.TryCut(poly3Ex, poly))
+            if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.MakePolyFit(poly3Ex, poly))
                 return false;
 
             try

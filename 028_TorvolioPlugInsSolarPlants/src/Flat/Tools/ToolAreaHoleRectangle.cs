@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaHoleRectangle(Document doc, BFoil foil)
-            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Success, 2, RectType.Rectangle2Point)
+            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Exclusive, 2, RectType.Rectangle2Point)
         {
             restrictToWorkingPlane = false;
         }
@@ -47,7 +47,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             Result res = base.TransferPoint(point);
             // The hole is cut only once two corners exist and an area was received. Without an
             // area, the points are simply accepted.
-            if (res == Result.NextTool && Points.Count >= 2 && mArea != null)
+            if (res == Result.Done && Points.Count >= 2 && mArea != null)
             {
                 if (referencePlane == null)
                     referencePlane = mArea.Props.Contour.GetPolygonPlane();
@@ -56,13 +56,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 poly.MoveEdgesParallel(mDistance, referencePlane);
 
                 Poly3Ex poly3Ex = new Poly3Ex(mArea.Props.Contour);
-                if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.TryCut(poly3Ex, poly))
+                if (!poly.IsValid || poly.IsSelfIntersecting || !SolarPlants.MakePolyFit(poly3Ex, poly))
                 {
                     // If the cut fails, both Points and Count are reset so the rectangle starts
                     // over from its first corner.
                     Points.Clear();
                     Count = 0;
-                    return Result.Success;
+                    return Result.GoOn;
                 }
 
                 try
@@ -81,11 +81,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 }
                 // If the update throws, the exception is logged and the tool still reports
                 // NextTool.
-                return Result.NextTool;
+                return Result.Done;
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
-            return Result.Success;
+            return Result.GoOn;
         }
 
         public override void OnDataReceived(Result result)

@@ -35,7 +35,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaPolygon(Document doc, BFoil foil)
-            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Success, PolyType.Line)
+            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Exclusive, PolyType.Polyline)
         {
             restrictToWorkingPlane = false;
             mProperties = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolarArea));
@@ -65,21 +65,21 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             if (!aborted)
             {
                 CreateObject();
-                return Result.NextTool;
+                return Result.Done;
             }
             return res;
         }
 
         protected override Result TransferPoint(Vector3 point)
         {
-            if (base.TransferPoint(point) == Result.NextTool && Poly.IsValid)
+            if (base.TransferPoint(point) == Result.Done && Poly.IsValid)
             {
                 CreateObject();
-                return Result.NextTool;
+                return Result.Done;
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
-            return Result.Success;
+            return Result.GoOn;
         }
 
         public override void OnDataReceived(Result result)
@@ -140,17 +140,17 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // Once a polygon has been taken over, the object transfer is complete and the base
             // handling is skipped.
             if (mPoly != null)
-                return Result.NextTool;
+                return Result.Done;
             return base.TransferObject();
         }
 
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result res = base.OnKeyDown(sender, e, viewMap);
-            if (res == Result.NextTool)
+            if (res == Result.Done)
             {
                 CreateObject();
-                return Result.NextTool;
+                return Result.Done;
             }
             return res;
         }
@@ -228,7 +228,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // areas will find them.
             if (props == null)
             {
-                props = new SolarPlantPartsListProperties(typeof(BaseSolarPlant));
+                props = new SolarPlantPartsListProperties(typeof(BaseSolarPlant), 0);
                 mProperties.Add(props);
             }
 

@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaRectangle(Document doc, BFoil foil)
-            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Success, 2, RectType.Rectangle2Point)
+            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Exclusive, 2, RectType.Rectangle2Point)
         {
             restrictToWorkingPlane = false;
             mProperties = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolarArea));
@@ -39,8 +39,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 mProperties.Add(new SolarAreaProperties());
             // Reads the distance default from the category of the first properties entry. This
             // entry is not necessarily SolarAreaProperties.
-            string catName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Application, mProperties[0]);
-            CyConfigCategory cat = GlobalConfig.Categories[catName];
+            string catName = Torvolio.PrilaZo.GlobalConfig.GetCategoryName(CyConfigCategoryType.Application, mProperties[0]);
+            CyConfigCategory cat = Torvolio.PrilaZo.GlobalConfig.Categories[catName];
             if (cat != null)
                 mDistance = cat.GetValue<double>("Distance", 0);
 
@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
         protected override Result TransferPoint(Vector3 point)
         {
-            if (base.TransferPoint(point) == Result.NextTool && Points.Count >= 2)
+            if (base.TransferPoint(point) == Result.Done && Points.Count >= 2)
             {
                 // The origin is the midpoint of the two drawn corners. It is taken before the
                 // offset, so it matches the offset rectangle's centre only when the offset is even
@@ -64,7 +64,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 SolarAreaProperties areaProps = mProperties.GetTypedObject(typeof(SolarAreaProperties))
                     as SolarAreaProperties;
                 if (areaProps == null)
-                    return Result.Invalid;
+                    return Result.GoOn;
 
                 // When no plane has been picked, the rectangle lies in the XY plane.
                 if (mReferencePlane == null)
@@ -85,21 +85,21 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
                 if (props == null)
                 {
-                    props = new SolarPlantPartsListProperties(typeof(BaseSolarPlant));
+                    props = new SolarPlantPartsListProperties(typeof(BaseSolarPlant), 0);
                     mProperties.Add(props);
                 }
 
                 var evtArgs = new CyGUI.Base.CyDialogDefaultsEventArgs();
-                evtArgs.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Object, props), true];
+                evtArgs.ConfigCategory = Torvolio.PrilaZo.GlobalConfig.Categories[Torvolio.PrilaZo.GlobalConfig.GetCategoryName(CyConfigCategoryType.Object, props), true];
 
                 BaseSolarArea obj = new BaseSolarArea(document, mProperties);
                 obj.Transformation.MoveTo(c);
                 document.Insert(obj, foil, undoText);
-                return Result.NextTool;
+                return Result.Done;
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
-            return Result.Success;
+            return Result.GoOn;
         }
 
         public override void OnDataReceived(Result result)

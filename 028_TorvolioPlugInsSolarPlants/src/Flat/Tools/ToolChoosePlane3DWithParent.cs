@@ -58,7 +58,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
         public override void SetStatusbarText()
         {
-            Application.StatusbarText = ResourceHelper.GetString("strStatusToolChoosePlane");
+            Application.StatusbarText = Torvolio.CyCore.ResourceHelper.GetString("strStatusToolChoosePlane");
         }
 
         protected override Result TransferPoint(Vector3 point)
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                     // was set above.
                     resultingObject = roofConstraint.InsertionRoofCreaseSurface;
 
-                    return Result.JobOverWithResult;
+                    return Result.Object;
                 }
             }
 
@@ -113,12 +113,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                         {
                             chosenPlane = new Plane(info[i].SnapPlane);
                             if (onlyHorizontal && !chosenPlane.Normal.NearEqual(Vector3.unitZ))
-                                return Result.None;
+                                return Result.GoOn;
 
                             // Tag carries the clicked point projected onto the plane.
                             chosenPlane.Tag = chosenPlane.Project(currentPoint);
                             base.ResultingObject = chosenPlane;
-                            return Result.JobOverWithResult;
+                            return Result.Object;
                         }
                     }
                 }
@@ -133,10 +133,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                     if (chosenPlane != null && chosenPlane.Normal.NearEqual(Vector3.unitZ))
                     {
                         base.ResultingObject = chosenPlane;
-                        return Result.JobOverWithResult;
+                        return Result.Object;
                     }
                     else
-                        return Result.None;
+                        return Result.GoOn;
                 }
                 // alle andere FÃ¤lle
                 else
@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                         chosenPlane.Tag = chosenPlane.Project(currentPoint);
                     }
                     base.ResultingObject = chosenPlane;
-                    return Result.JobOverWithResult;
+                    return Result.Object;
                 }
             }
             // dieser Sonderfall kÃ¶nnte bei falschen Constraintsets auf 2D auftreten
@@ -158,10 +158,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 chosenPlane = new Plane((currentViewMap as ViewMap2D).ViewMan2D.ViewPlane);
                 chosenPlane.Tag = chosenPlane.Project(currentPoint);
                 base.ResultingObject = chosenPlane;
-                return Result.JobOverWithResult;
+                return Result.Object;
             }
             // Reached only in a 3D view when no snap entry has a plane.
-            return Result.None;
+            return Result.GoOn;
         }
 
         public Plane ChosenPlane => chosenPlane;
@@ -234,7 +234,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                     Vector3 intersectionPoint = new Vector3();
                     Vector2 uvPoint = new Vector2();
                     ISceneNode newSceneNode = null;
-                    selectedNode.GetRayIntersection(new Ray(rayLine), ref newSceneNode, currentPoint, intersectionPoint, uvPoint, out int index);
+                    selectedNode.GetRayIntersection(new Ray(rayLine.p1, rayLine.Direction), ref newSceneNode, currentPoint, intersectionPoint, uvPoint, out int index);
 
                     int v0 = 0, v1 = 0, v2 = 0;
                     Vector3 p0 = new Vector3(),

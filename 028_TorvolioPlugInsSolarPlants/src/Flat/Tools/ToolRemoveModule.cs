@@ -20,7 +20,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         private BaseSolarArea area;
         private GridIndex gridIndex;
 
-        public ToolRemoveModule(Document doc, BFoil foil) : base(doc, foil, string.Empty, null, ExclusiveMode.DoNotKillFormerTool)
+        public ToolRemoveModule(Document doc, BFoil foil) : base(doc, foil, string.Empty, null, ExclusiveMode.Nestable)
         {
             restrictToWorkingPlane = false;
             cursor = new CursorEditModule(this);
@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // Clicking does nothing unless the last cursor move left an area and a valid grid
             // field under the cursor.
             if (area == null || !gridIndex.IsValid) 
-                return Result.Idle;
+                return Result.GoOn;
 
             var wasInitialized = area.InitializeUpdate();
             try
@@ -69,7 +69,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 area.FinalizeUpdate(wasInitialized);
             }
 
-            return Result.Idle;
+            return Result.GoOn;
         }
 
         private void cursorModifyObject()
@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
             try
             {
-                area = viewMap.ObjectUnderCursor(currentPoint, SolarPlants.GlobalHin) as BaseSolarArea;
+                area = viewMap.ObjectUnderCursor(currentPoint, SolarPlants.Flat3DDetectionArgs) as BaseSolarArea;
                 if (area == null) 
                     return;
 

@@ -30,13 +30,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         /// </summary>
         /// <param name="doc">Doc</param>
         /// <param name="foil">Foil to add grid to</param>
-        public ToolSetGrid(Document doc, BFoil foil) : base(doc, foil, Strings.strToolSetGrid, null, ExclusiveMode.DoNotKillFormerTool)
+        public ToolSetGrid(Document doc, BFoil foil) : base(doc, foil, Strings.strToolSetGrid, null, ExclusiveMode.Nestable)
         {
             restrictToWorkingPlane = false;
         }
 
         public ToolSetGrid(Document doc, BFoil foil, string undoText) 
-            : base(doc, foil, undoText, null, ExclusiveMode.DoNotKillFormerTool)
+            : base(doc, foil, undoText, null, ExclusiveMode.Nestable)
         {
             restrictToWorkingPlane = false;
         }
@@ -90,7 +90,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // Until an area has been picked there is no plane to place the grid on, so the point
             // is rejected.
             if (referencePlane == null || referenceArea == null)
-                return Result.NoData;
+                return Result.GoOn;
 
             var wasInitialized = referenceArea.InitializeUpdate();
             try
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             }
 
             // DataReceived is returned even after a logged failure.
-            return Result.DataReceived;
+            return Result.Done;
         }
 
         public override void OnDataReceived(Result result)
@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 referencePlane = referenceArea.Props.Contour.GetPolygonPlane();
                 // An outer contour stored with inner winding is reversed and the plane recomputed,
                 // so the plane normal comes from the contour's reversed winding.
-                if (referenceArea.Props.Contour[0].Winding == PolyWinding.Inner )
+                if (referenceArea.Props.Contour[0].Winding == Util.WindingRule.Clockwise )
                 {
                     referenceArea.Props.Contour[0].Revert();
                     referencePlane = referenceArea.Props.Contour.GetPolygonPlane();

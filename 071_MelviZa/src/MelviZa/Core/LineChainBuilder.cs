@@ -2,10 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using devDept.Eyeshot;
-using devDept.Eyeshot.Entities;
-using devDept.Geometry;
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
 namespace MelviZa.Core
 {
@@ -15,7 +12,7 @@ namespace MelviZa.Core
 	class LineChainBuilder
 	{
 		
-		private List<Brivelin.CyMath.Geo2D.Line2> lines = new List<Brivelin.CyMath.Geo2D.Line2>();
+		private List<Torvolio.CyMath.Geo2D.Line2> lines = new List<Torvolio.CyMath.Geo2D.Line2>();
 
 		
 		/// <summary>
@@ -26,17 +23,17 @@ namespace MelviZa.Core
 		
 		const double PointTolerance = 0.00001;
 
-		public LineChainBuilder(List<Brivelin.CyMath.Geo2D.Line2> input)
+		public LineChainBuilder(List<Torvolio.CyMath.Geo2D.Line2> input)
 		{
 			lines.AddRange(input);
 		}
 
 		
-		private bool AreOverlapping(Brivelin.CyMath.Geo2D.Line2 ls0, Brivelin.CyMath.Geo2D.Line2 ls1)
+		private bool AreOverlapping(Torvolio.CyMath.Geo2D.Line2 ls0, Torvolio.CyMath.Geo2D.Line2 ls1)
 		{
 			// True for collinear overlapping segments, or for identical segments in either
 			// direction.
-			if (Brivelin.CyMath.Vector2.OverlapingTwoLines(ls0.p1, ls0.p2, ls1.p1, ls1.p2, 0.00001, -0.0001))
+			if (Torvolio.CyMath.Vector2.OverlapingTwoLines(ls0.p1, ls0.p2, ls1.p1, ls1.p2, 0.00001, -0.0001))
 			{
 				return true;
 			}
@@ -52,9 +49,9 @@ namespace MelviZa.Core
 		}
 
 		
-		private void Reverse(Brivelin.CyMath.Geo2D.Line2 ls)
+		private void Reverse(Torvolio.CyMath.Geo2D.Line2 ls)
 		{
-			Brivelin.CyMath.Vector2 vector = ls.p1;
+			Torvolio.CyMath.Vector2 vector = ls.p1;
 			ls.p1 = ls.p2;
 			ls.p2 = vector;
 		}
@@ -118,12 +115,12 @@ namespace MelviZa.Core
 			int count = lines.Count;
 			LinkNodeList nodes = new LinkNodeList();
 			int index = 0;
-			foreach (Brivelin.CyMath.Geo2D.Line2 ls in lines)
+			foreach (Torvolio.CyMath.Geo2D.Line2 ls in lines)
 			{
 				nodes.Add(new LinkNode()
 				{
 					Index = index++,
-					Line = ls.Clone() as Brivelin.CyMath.Geo2D.Line2
+					Line = ls.Clone() as Torvolio.CyMath.Geo2D.Line2
 				});
 			}
 			LinkNodeList remaining = new LinkNodeList();
@@ -233,7 +230,7 @@ namespace MelviZa.Core
 		/// <summary>
 		/// Clears plys but only appends to lls. Returns false only for empty input.
 		/// </summary>
-		public bool Process(List<Brivelin.CyMath.Geo2D.Poly2> plys, List<Brivelin.CyMath.Geo2D.Line2> lls)
+		public bool Process(List<Torvolio.CyMath.Geo2D.Poly2> plys, List<Torvolio.CyMath.Geo2D.Line2> lls)
 		{
 			plys.Clear();
 			if (lines.Count < 1)
@@ -248,7 +245,7 @@ namespace MelviZa.Core
 				{
 					continue;
 				}
-				Brivelin.CyMath.Geo2D.Line2 line = chain[0].Line.Clone() as Brivelin.CyMath.Geo2D.Line2;
+				Torvolio.CyMath.Geo2D.Line2 line = chain[0].Line.Clone() as Torvolio.CyMath.Geo2D.Line2;
 				lls.Add(line);
 				int index = 1;
 				while (index < chain.Count)
@@ -261,7 +258,7 @@ namespace MelviZa.Core
 					}
 					else
 					{
-						line = chain[index].Line.Clone() as Brivelin.CyMath.Geo2D.Line2;
+						line = chain[index].Line.Clone() as Torvolio.CyMath.Geo2D.Line2;
 						lls.Add(line);
 					}
 					index++;
@@ -274,7 +271,7 @@ namespace MelviZa.Core
 				{
 					continue;
 				}
-				Brivelin.CyMath.Geo2D.Poly2 poly = new Brivelin.CyMath.Geo2D.Poly2();
+				Torvolio.CyMath.Geo2D.Poly2 poly = new Torvolio.CyMath.Geo2D.Poly2();
 				foreach (LinkNode node in chain)
 				{
 					bool added = poly.AddPoint(node.Line.p1);
@@ -303,19 +300,19 @@ namespace MelviZa.Core
 			public int Index = -1;
 
 			
-			public Brivelin.CyMath.Geo2D.Line2 Line;
+			public Torvolio.CyMath.Geo2D.Line2 Line;
 
 			
 			public LinkNode Next;
 
 			
-			public Brivelin.CyMath.Vector2 NextPoint;
+			public Torvolio.CyMath.Vector2 NextPoint;
 
 			
 			public LinkNode Previous;
 
 			
-			public Brivelin.CyMath.Vector2 PreviousPoint;
+			public Torvolio.CyMath.Vector2 PreviousPoint;
 
 			public LinkNode()
 			{
@@ -328,10 +325,10 @@ namespace MelviZa.Core
 			/// </summary>
 			public void LinkReversed(LinkNode m)
 			{
-				Brivelin.CyMath.Geo2D.Line2 ls = m.Line;
+				Torvolio.CyMath.Geo2D.Line2 ls = m.Line;
 				if (this.Next == null && this.Line.p2.NearEqual(ls.p2, 0.00001))
 				{
-					Brivelin.CyMath.Vector2 vector = ls.p2;
+					Torvolio.CyMath.Vector2 vector = ls.p2;
 					ls.p2 = ls.p1;
 					ls.p1 = vector;
 					this.Next = m;
@@ -339,7 +336,7 @@ namespace MelviZa.Core
 				}
 				if (this.Previous == null && this.Line.p1.NearEqual(ls.p1, 0.00001))
 				{
-					Brivelin.CyMath.Vector2 vector1 = ls.p2;
+					Torvolio.CyMath.Vector2 vector1 = ls.p2;
 					ls.p2 = ls.p1;
 					ls.p1 = vector1;
 					this.Previous = m;
@@ -348,7 +345,7 @@ namespace MelviZa.Core
 
 			public void LinkNext(LinkNode m)
 			{
-				Brivelin.CyMath.Geo2D.Line2 ls = m.Line;
+				Torvolio.CyMath.Geo2D.Line2 ls = m.Line;
 				if (this.Next == null && this.Line.p2.NearEqual(ls.p1, 0.00001))
 				{
 					this.Next = m;
@@ -365,7 +362,7 @@ namespace MelviZa.Core
 			
 			public void TryLinkNext(LinkNode m)
 			{
-				Brivelin.CyMath.Geo2D.Line2 ls = m.Line;
+				Torvolio.CyMath.Geo2D.Line2 ls = m.Line;
 				if (this.Next == null)
 				{
 					if (this.Line.p2.NearEqual(ls.p1, 0.00001))

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Xml.Serialization;
 using A;
+using MelviZa.Core;
 
 namespace MelviZa.Ifc
 {
@@ -188,7 +189,7 @@ namespace MelviZa.Ifc
 
         public string GetXmlString()
         {
-            return BX.L(this);
+            return XmlSerializationHelper.Serialize(this);
         }
 
         /// <summary>
@@ -196,7 +197,7 @@ namespace MelviZa.Ifc
         /// </summary>
         public static IfcThermalMaterialList FromXmlString(string xml)
         {
-            return BX.L(xml, typeof(IfcThermalMaterialList)) as IfcThermalMaterialList;
+            return XmlSerializationHelper.Deserialize(xml, typeof(IfcThermalMaterialList)) as IfcThermalMaterialList;
         }
     }
 }

@@ -2,7 +2,9 @@ using System;
 using System.Xml.Serialization;
 using System.Collections.Generic;
 
-using CyMath = Brivelin.CyMath;
+using MelviZa.Core;
+
+using CyMath = Torvolio.CyMath;
 
 namespace MelviZa.Ifc {
   /// <summary>
@@ -48,7 +50,7 @@ namespace MelviZa.Ifc {
     }
 
     public string GetXmlString() {
-      return(XmlDataUtil.ToXMLString(this));
+      return(XmlSerializationHelper.Serialize(this));
     }
 
     /// <summary>
@@ -56,7 +58,7 @@ namespace MelviZa.Ifc {
     /// "as" cast.
     /// </summary>
     public static IfcSectionalProperties FromXmlString(string xml) {
-      return(XmlDataUtil.FromXMLString(xml, typeof(IfcSectionalProperties)) as IfcSectionalProperties);
+      return(XmlSerializationHelper.Deserialize(xml, typeof(IfcSectionalProperties)) as IfcSectionalProperties);
     }
   }
 

@@ -1,21 +1,21 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Elements.Surfaces;
-using Brivelin.CyAEC.Model;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Export;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using static Brivelin.CyMath.Util;
-using Brivelin.CyPlugIn;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements.Surfaces;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Export;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using static Torvolio.CyMath.Util;
+using Torvolio.CyPlugIn;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
 using Brivelin.PlugIns.SurfaceEditor.GridElements.Elements;
 using Brivelin.PlugIns.SurfaceEditor.GridElements.Grid;
 using Brivelin.PlugIns.SurfaceEditor.GridElements.PartsList;
@@ -24,8 +24,13 @@ using Brivelin.PlugIns.SurfaceEditor.GridElements.Tools;
 using Brivelin.PlugIns.SurfaceEditor.Resources;
 using Brivelin.PlugIns.SurfaceEditor.Tools;
 using Strings = Brivelin.PlugIns.SurfaceEditor.Resources.Strings;
-using Geo2D = Brivelin.CyMath.Geo2D;
-using Geo3D = Brivelin.CyMath.Geo3D;
+using Geo2D = Torvolio.CyMath.Geo2D;
+using Geo3D = Torvolio.CyMath.Geo3D;
+using Torvolio.PlugIns.SurfaceEditor;
+using CyCore = Torvolio.CyCore;
+using CyPlugIn = Torvolio.CyPlugIn;
+using CyAEC = Torvolio.CaltaRa;
+using SurfaceContour = Torvolio.CaltaRa.Elements.Surfaces.SurfaceContour;
 
 namespace Brivelin.PlugIns.SurfaceEditor
 {
@@ -92,7 +97,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
         /// Initializes this instance.
         /// </summary>
         /// <param name="plugInHost">The plugIn host.</param>
-        /// <exception cref="Brivelin.CyCore.PlugIn.InvalidHostAppException"></exception>
+        /// <exception cref="Torvolio.CyCore.PlugIn.InvalidHostAppException"></exception>
         public void Initialize(CyPlugIn.IPlugInHost plugInHost)
         {
             // Any other host application is rejected before anything is registered, so a failed

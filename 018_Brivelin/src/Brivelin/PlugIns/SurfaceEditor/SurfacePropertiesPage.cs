@@ -3,21 +3,23 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Drawing;
 using System.Drawing.Drawing2D;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyAEC.Elements.Surfaces;
-using Brivelin.CyCore.Graphics3D;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyGUI.Localization;
-using Brivelin.CyGUI.Sketches;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CySolid.Geometries;
-using Brivelin.PrilaZo;
-using Brivelin.CyVisu;
-using Brivelin.CyVisu.Public;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Surfaces;
+using Torvolio.CyCore.Graphics3D;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Sketches;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.PrilaZo;
+using Torvolio.CyVisu;
+using Torvolio.CyVisu.Public;
+using Torvolio.PlugIns.SurfaceEditor;
+using CyGUI = Torvolio.CyGUI;
+using ResourceHelper = Torvolio.PlugIns.SurfaceEditor.ResourceHelper;
+using SurfaceContour = Torvolio.CaltaRa.Elements.Surfaces.SurfaceContour;
 
 namespace Brivelin.PlugIns.SurfaceEditor
 {
@@ -48,7 +50,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
         private ComboBox cboPolyType;
         private GroupBox grpSurfaceSettings;
         private NumericEditor numWidth;
-        private CyAEC.Materials.AECMaterialSelector aecMaterialSelector;
+        private Torvolio.CaltaRa.Materials.AECMaterialSelector aecMaterialSelector;
         private TextureTransformSelector textureTransformSelector;
         private Label lblTranslation;
         private CheckBox chkUniformBorder;
@@ -144,15 +146,15 @@ namespace Brivelin.PlugIns.SurfaceEditor
             // Reentry guard. Setting control values below raises change events that call back into
             // this method.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.None;
+                return UpdateDialogDataResult.NoOperation;
 
             if (this.surfaceProperties == null)
-                return UpdateDialogDataResult.Invalid;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
-            UpdateDialogDataResult result = UpdateDialogDataResult.Unchanged;
+            UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
 
             if (!(this.Data.Parent is BaseSurface))
-                return UpdateDialogDataResult.Invalid;
+                return UpdateDialogDataResult.DataTypeInvalid;
 
             this.updatingDialogData = true;
 
@@ -180,7 +182,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                     }
 
                     this.surfaceProperties.Offset = this.numOffset.Value;
-                    result = UpdateDialogDataResult.Changed;
+                    result = UpdateDialogDataResult.DataValidated;
                 }
                 else //Load the settings from the surface
                 {
@@ -200,7 +202,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                             this.chkCreateOpening.Checked = this.surfaceProperties.Contours[this.cboPolyType.SelectedIndex].Create;
                     }
 
-                    result = UpdateDialogDataResult.Loaded;
+                    result = UpdateDialogDataResult.DialogUpdated;
                 }
 
             }
@@ -320,7 +322,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
             // Both the 3D preview and the 2D drawings are shifted, because the framed polygons
             // come from the preview and must line up with the drawings.
             preview.Translate(new Vector3(extW / 2, extH / 2, 0));
-            drawings.Translate(new Vector2(extW / 2, extH / 2));
+            drawings.Translate(new Vector3(extW / 2, extH / 2, 0));
 
             SketchPolygon sp = new SketchPolygon(this.sketchDynamic, drawings[0][0]);
             sp.Filling.FillStyle = CyGUI.Drawing.FillStyle.Solid;
@@ -335,7 +337,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                 if (!this.surfaceProperties.Contours[i2].Create)
                 {
                     osp.Filling.BackColor = Color.Transparent;
-                    osp.Filling.FillStyle = CyGUI.Drawing.FillStyle.Clear;
+                    osp.Filling.FillStyle = CyGUI.Drawing.FillStyle.Empty;
                     osp.LineProps.LineColor = Color.Gray;
                 }
                 else
@@ -361,7 +363,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                 // The preview plane has already been flipped for Direction -1, so the frame is
                 // computed uninverted to match the drawing.
                 orig.Inverted = false;
-                Poly3 poly = SurfaceEditor.GetFramedSurface(orig, preview, i);
+                Poly3 poly = SurfaceEditor.ibReload(orig, preview, i);
                 Poly2 polyView = new Poly2();
                 foreach (Vector3 p in poly.Points)
                     polyView.Points.Add(new Vector2(p.x, p.y));
@@ -428,7 +430,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                     if (!this.surfaceProperties.Contours[i].Create)
                     {
                         spr.Filling.BackColor = Color.Transparent;
-                        spr.Filling.FillStyle = CyGUI.Drawing.FillStyle.Clear;
+                        spr.Filling.FillStyle = CyGUI.Drawing.FillStyle.Empty;
                         spr.LineProps.LineColor = Color.Gray;
                     }
                     else
@@ -554,32 +556,32 @@ namespace Brivelin.PlugIns.SurfaceEditor
         {
 			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(SurfacePropertiesPage));
 			this.grpName = new System.Windows.Forms.GroupBox();
-			this.numArea = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numArea = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblArea = new System.Windows.Forms.Label();
-			this.aecMaterialSelector = new Brivelin.CyAEC.Materials.AECMaterialSelector();
+			this.aecMaterialSelector = new Torvolio.CaltaRa.Materials.AECMaterialSelector();
 			this.lblTranslation = new System.Windows.Forms.Label();
-			this.textureTransformSelector = new Brivelin.CyCore.Graphics3D.TextureTransformSelector();
-			this.numOffset = new Brivelin.CyGUI.Controls.NumericEditor();
-			this.numHeight = new Brivelin.CyGUI.Controls.NumericEditor();
-			this.numWidth = new Brivelin.CyGUI.Controls.NumericEditor();
-			this.numThickness = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.textureTransformSelector = new Torvolio.CyCore.Graphics3D.TextureTransformSelector();
+			this.numOffset = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.numHeight = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.numWidth = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.numThickness = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblHeight = new System.Windows.Forms.Label();
 			this.lblThickness = new System.Windows.Forms.Label();
 			this.lblWidth = new System.Windows.Forms.Label();
 			this.grpSize = new System.Windows.Forms.GroupBox();
-			this.sketchDynamic = new Brivelin.CyGUI.Sketches.SketchDynamic();
+			this.sketchDynamic = new Torvolio.CyGUI.Sketches.SketchDynamic();
 			this.grpSurfaceSettings = new System.Windows.Forms.GroupBox();
-			this.numUniformBorder = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numUniformBorder = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.chkUniformBorder = new System.Windows.Forms.CheckBox();
 			this.lblSurfacePoly = new System.Windows.Forms.Label();
 			this.chkCreateOpening = new System.Windows.Forms.CheckBox();
 			this.cboPolyType = new System.Windows.Forms.ComboBox();
 			this.lblUpperBorder = new System.Windows.Forms.Label();
 			this.blbLeftBorder = new System.Windows.Forms.Label();
-			this.numLowerBorder = new Brivelin.CyGUI.Controls.NumericEditor();
-			this.numRightBorder = new Brivelin.CyGUI.Controls.NumericEditor();
-			this.numLeftBorder = new Brivelin.CyGUI.Controls.NumericEditor();
-			this.numUpperBorder = new Brivelin.CyGUI.Controls.NumericEditor();
+			this.numLowerBorder = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.numRightBorder = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.numLeftBorder = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.numUpperBorder = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblLowerBorder = new System.Windows.Forms.Label();
 			this.lblRightBorder = new System.Windows.Forms.Label();
 			this.btnAdjustBase = new System.Windows.Forms.Button();
@@ -626,7 +628,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			this.numArea.MaxValue = 1E+13;
 			this.numArea.MinValue = -100;
 			this.numArea.Name = "numArea";
-			this.numArea.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			// 
 			// lblArea
 			// 
@@ -656,21 +658,21 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			resources.ApplyResources(this.numOffset, "numOffset");
 			this.numOffset.MinValue = -100;
 			this.numOffset.Name = "numOffset";
-			this.numOffset.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numOffset.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			// 
 			// numHeight
 			// 
 			this.numHeight.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			// 
 			// numWidth
 			// 
 			this.numWidth.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numWidth, "numWidth");
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			// 
 			// numThickness
 			// 
@@ -678,7 +680,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			resources.ApplyResources(this.numThickness, "numThickness");
 			this.numThickness.MaxValue = 6.283185D;
 			this.numThickness.Name = "numThickness";
-			this.numThickness.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			// 
 			// lblHeight
 			// 
@@ -738,7 +740,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			this.numUniformBorder.MinValue = -1000;
 			this.numUniformBorder.Name = "numUniformBorder";
 			this.numUniformBorder.Value = 0;
-			this.numUniformBorder.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numUniformBorder.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			// 
 			// chkUniformBorder
 			// 
@@ -788,7 +790,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			this.numLowerBorder.MinValue = -1000;
 			this.numLowerBorder.Name = "numLowerBorder";
 			this.numLowerBorder.Value = 0;
-			this.numLowerBorder.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numLowerBorder.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			this.numLowerBorder.ValueChanging += new System.EventHandler(this.Border_ValueChanged);
 			this.numLowerBorder.ValueChanged += new System.EventHandler(this.Border_ValueChanged);
 			// 
@@ -801,7 +803,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			this.numRightBorder.MinValue = -1000;
 			this.numRightBorder.Name = "numRightBorder";
 			this.numRightBorder.Value = 0;
-			this.numRightBorder.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numRightBorder.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			this.numRightBorder.ValueChanging += new System.EventHandler(this.Border_ValueChanged);
 			this.numRightBorder.ValueChanged += new System.EventHandler(this.Border_ValueChanged);
 			// 
@@ -814,7 +816,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			this.numLeftBorder.MinValue = -1000;
 			this.numLeftBorder.Name = "numLeftBorder";
 			this.numLeftBorder.Value = 0;
-			this.numLeftBorder.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numLeftBorder.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			this.numLeftBorder.ValueChanging += new System.EventHandler(this.Border_ValueChanged);
 			this.numLeftBorder.ValueChanged += new System.EventHandler(this.Border_ValueChanged);
 			// 
@@ -827,7 +829,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
 			this.numUpperBorder.MinValue = -1000;
 			this.numUpperBorder.Name = "numUpperBorder";
 			this.numUpperBorder.Value = 0;
-			this.numUpperBorder.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Integer;
+			this.numUpperBorder.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
 			this.numUpperBorder.ValueChanging += new System.EventHandler(this.Border_ValueChanged);
 			this.numUpperBorder.ValueChanged += new System.EventHandler(this.Border_ValueChanged);
 			// 

@@ -4,19 +4,13 @@ using System.Collections.Generic;
 using System.Runtime.Serialization;
 
 using Torvolio.CyCore ;
-using Torvolio.CyCore.Base ;
 using Torvolio.CyCore.Collections ;
-using Torvolio.CyCore.PlugInApp ;
-using Torvolio.PrilaZo.Base;
 using Torvolio.CyMath ;
 using Torvolio.CyMath.Geo3D ;
 using Torvolio.CyMath.Collections;
 using Torvolio.CaltaRa.Elements ;
 using Torvolio.CaltaRa.Elements.Surfaces ;
-using Torvolio.CaltaRa.Elements.OpeningPortal;
-using Torvolio.CaltaRa.VisuModel;
 using Torvolio.CyGUI.Base;
-using Torvolio.CyGUI.DataModel;
 
 namespace Torvolio.PlugIns.SurfaceEditor 
 {
@@ -58,7 +52,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 			// Openings are updated before the size is read so the properties reflect the current
 			// geometry.
 			base.UpdateOpenings( true ) ;
-			SurfaceProperties sp = ObjectProps.GetTypedObject( typeof( SurfaceProperties ) ) as SurfaceProperties ;
+			SurfaceProperties sp = Properties.GetTypedObject( typeof( SurfaceProperties ) ) as SurfaceProperties ;
 			if( sp != null )
 			{
 				Poly3Ex p = new Poly3Ex( contours[ 0 ] ) ;
@@ -92,7 +86,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 			{
 				switch(eventArgs.Description) 
 				{
-					case BaseObjectEventDescription.Properties : 
+					case BaseObjectEventDescription.ObjectChanged : 
 					{
 						// The Editable test can never hold inside the Properties case, so only an
 						// opening as data triggers a reapply here.
@@ -103,7 +97,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 						}
 					break;					
 					}
-					case BaseObjectEventDescription.Move : 
+					case BaseObjectEventDescription.ObjectMoved : 
 					{
 						// The false argument passes on to Move; the data must be a Vector3 or the
 						// cast throws.
@@ -116,7 +110,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 							isMoving = true ;
 					break;
 					}
-					case BaseObjectEventDescription.Rotate : 
+					case BaseObjectEventDescription.ObjectRotated : 
 					{
 						BaseObjectEventDataRotated data = eventArgs.Data as BaseObjectEventDataRotated ; 
 						// Rotate events without rotation data are ignored rather than failing.

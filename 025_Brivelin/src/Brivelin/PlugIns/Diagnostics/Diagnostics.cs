@@ -3,17 +3,17 @@ using System.Reflection;
 using System.Windows.Forms;
 using System.Drawing;
 
-using Brivelin.CyCore;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyPlugIn;
-using Brivelin.PrilaZo;
-using Application = Brivelin.CyCore.Application;
+using Torvolio.CyCore;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyPlugIn;
+using Torvolio.PrilaZo;
+using Application = Torvolio.CyCore.Application;
 
 
-namespace Brivelin.PlugIns.Diagnostics
+namespace Torvolio.PlugIns.Diagnostics
 {
-	public class Diagnostics : IPlugIn
+	public partial class Diagnostics : IPlugIn
 	{
 		#region Variables resp. Properties
 
@@ -276,23 +276,6 @@ namespace Brivelin.PlugIns.Diagnostics
 			}
 		}
 	
-		/// <summary>
-		/// No menu entry built in Initialize subscribes this handler.
-		/// </summary>
-		private void ToolClickTest(IView view, Guid cateTools)
-		{
-			try
-			{
-				ToolShowTest s = new ToolShowTest();
-				DialogResult result = s.ShowDialog(Application.MDIWindow);
-			}
-			catch(Exception ex)
-			{
-				Logging.Log(this, "Message Errro", ex.Message, LoggingType.Error );
-				DialogResult result = MessageBox.Show(ex.Message);
-			}
-		}
-		
 		//***** Variablen *******************************************
 		
 		private static readonly ImageList _iconList       = new ImageList();

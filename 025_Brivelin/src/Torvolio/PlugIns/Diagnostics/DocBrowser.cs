@@ -8,9 +8,8 @@ using System.Windows.Forms;
 
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
-using Torvolio.PrilaZo.CyMath;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Document;
+using static Torvolio.CyCore.Document;
 using Torvolio.CyCore.Sections;
 using Torvolio.CyCore.Collections;
 using Torvolio.CaltaRa;
@@ -22,7 +21,6 @@ using Torvolio.CyGUI.Base;
 
 using Infragistics.Win.UltraWinTree;
 
-using Torvolio.PlugIns.PowerPlan.Managers.AECM;
 using Torvolio.PlugIns.PowerPlan;
 
 using Application = Torvolio.CyCore.Application;

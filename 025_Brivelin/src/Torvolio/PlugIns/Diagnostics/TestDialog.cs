@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.Diagnostics
             CyConfig currCfg;
             try
             {
-                currCfg = new CyConfig("aecDefaults", false, CyConfigStorageType.AddOnOption);
+                currCfg = new CyConfig("aecDefaults", false, CyConfigStorageType.LocalUserAppData);
             }
             catch (Exception ex)
             {
@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.Diagnostics
 
             foreach (CyConfigOption option in currCfg.Categories[0].Options)
             {
-                if (option.ValueType == CyConfigValueType.String && option.Value != null)
+                if (option.ValueType == CyConfigValueType.SystemString && option.Value != null)
                 {
                     if (AECManager.MaterialDatabase.FindMaterial(option.Value as string) != null)
                     {
@@ -403,7 +403,7 @@ namespace Torvolio.PlugIns.Diagnostics
                 txtMaterialCheck.AppendText(Environment.NewLine);
                 AppendText(txtMaterialCheck);
                 files = new StringCollection();
-                foreach (PathListItem path in IOManager.IORegistry[CyFileType.Map].DefaultPaths)
+                foreach (PathListItem path in IOManager.IORegistry[CyFileType.Texture].DefaultPaths)
                 {
                     sb.Remove(0, sb.Length);
                     sb.Append("Searching ");
@@ -476,7 +476,7 @@ namespace Torvolio.PlugIns.Diagnostics
             }
             else
             {
-                foil.Document.SelectObjects(sl);
+                foil.Document.SelectObjects(sl, true);
 
                 result = string.Format(ResourceHelper.GetString("strWallsSelected"), sl.Count);
             }
@@ -506,7 +506,7 @@ namespace Torvolio.PlugIns.Diagnostics
             }
             else
             {
-                foil.Document.SelectObjects(selection);
+                foil.Document.SelectObjects(selection, true);
 
                 result = string.Format(ResourceHelper.GetString("strWallsSelected"), selection.Count);
             }
@@ -618,7 +618,7 @@ namespace Torvolio.PlugIns.Diagnostics
                             BChildText txt = (BChildText) o;
                             if (
                                 MessageBox.Show(string.Format(ResourceHelper.GetString("strTextDelete"),
-                                                              txt.GetTypeName(TypeNameCase.AsIs), txt.TextProps.Text, Environment.NewLine),
+                                                              txt.GetTypeName(TypeNameCase.Singular), txt.TextProps.Text, Environment.NewLine),
                                                 ResourceHelper.GetString("msgAttention"), MessageBoxButtons.YesNo,
                                                 MessageBoxIcon.Question) == DialogResult.Yes)
                             {
@@ -672,7 +672,7 @@ namespace Torvolio.PlugIns.Diagnostics
                     {
                         // Removals for one foil are applied together after its loop, with undo, so
                         // the foil's list is not changed during enumeration.
-                        aecDocument.Remove(removeObjList, Document.UndoMode.Undo);
+                        aecDocument.Remove(removeObjList, Document.UndoMode.CreateItem);
                     }
                 }
             }
@@ -682,7 +682,7 @@ namespace Torvolio.PlugIns.Diagnostics
                 foreach (BFoil foil in deleteObjList)
                 {
                     // Story-less foils are removed one by one, each with its own undo entry.
-                    aecDocument.Remove(foil, Document.UndoMode.Undo);
+                    aecDocument.Remove(foil, Document.UndoMode.CreateItem);
                 }
             }
         }
@@ -704,7 +704,7 @@ namespace Torvolio.PlugIns.Diagnostics
             {
                 // Records whether this call really disabled the view managers, so that finally
                 // re-enables them only in that case.
-                disViewMans = doc.DisableAllViewMans();
+                disViewMans = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
 
                 int counter = 0;
                 foreach (var foil in doc.DocumentGroup.BaseObjectList)
@@ -819,7 +819,7 @@ namespace Torvolio.PlugIns.Diagnostics
             }
             else
             {
-                foil.Document.SelectObjects(selection);
+                foil.Document.SelectObjects(selection, true);
 
                 result = string.Format(ResourceHelper.GetString("strWallsSelected"), selection.Count);
             }
@@ -880,7 +880,7 @@ namespace Torvolio.PlugIns.Diagnostics
             if (aecDocument == null) return;
             try
             {
-                aecDocument.DisableAllViewMans();
+                aecDocument.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                 BaseTerrain baseTerrain = null;
 
                 foreach (var foil in aecDocument.DocumentGroup.BaseObjectList)
@@ -985,7 +985,7 @@ namespace Torvolio.PlugIns.Diagnostics
 
             if (delSections.Count > 0)
             {
-                Application.ActiveDocument.Remove((new BaseObjectCollList(delSections.ToArray())), Document.UndoMode.NoUndo);
+                Application.ActiveDocument.Remove((new BaseObjectCollList(delSections.ToArray())), Document.UndoMode.None);
             }
         }
 
@@ -1002,7 +1002,7 @@ namespace Torvolio.PlugIns.Diagnostics
             if (doc == null) return;
             try
             {
-                disViewMans = doc.DisableAllViewMans();
+                disViewMans = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
                 foreach (var foil in doc.DocumentGroup.BaseObjectList.OfType<BFoilAEC>())
                 {
                     foreach (BRoomText roomText in foil.BaseObjectList.OfType<BRoomText>())
@@ -1068,7 +1068,7 @@ namespace Torvolio.PlugIns.Diagnostics
             }
             else
             {
-                foil.Document.SelectObjects(selection);
+                foil.Document.SelectObjects(selection, true);
 
                 result = string.Format(ResourceHelper.GetString("strUnreferencedPowerSymbolsSelected"), selection.Count);
             }
@@ -1090,13 +1090,13 @@ namespace Torvolio.PlugIns.Diagnostics
         private int ResetIntersection(Document document, BaseWall wallA)
         {
             int reshapeCount = 0;
-            foreach (var intersectionWall in wallA.intersectedWalls)
+            foreach (IntersectionWall intersectionWall in wallA.intersectedWalls)
             {
                 // Intersection entries whose wall no longer exists in the document are ignored.
                 var wallB = document.FindBaseObjectByGuid(intersectionWall.WallGuid) as BaseWall;
                 if (wallB != null)
                 {
-                    if (intersectionWall.Location == IntersectionLocation.Start)
+                    if (intersectionWall.Location == IntersectionLocation.Beginning)
                     {
                         var inters = wallB.CenterLine.Intersection(wallA.CenterLine);
                         if (inters.IsIntersecting && inters.Intersection3 != null &&
@@ -1117,7 +1117,7 @@ namespace Torvolio.PlugIns.Diagnostics
                             break;
                         }
                     }
-                    else if (intersectionWall.Location == IntersectionLocation.Finish)
+                    else if (intersectionWall.Location == IntersectionLocation.End)
                     {
                         var inters = wallB.CenterLine.Intersection(wallA.CenterLine);
                         if (inters.IsIntersecting && inters.Intersection3 != null &&

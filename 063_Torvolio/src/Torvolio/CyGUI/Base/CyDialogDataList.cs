@@ -12,6 +12,8 @@ namespace Torvolio.CyGUI.Base
 	public class CyDialogDataList : ArrayList, ICyDialogDataList
 	{
 		private object parent;
+		[System.Runtime.Serialization.OptionalField]
+		private Torvolio.PrilaZo.IO.FileChunkList dataBlackBox;
 
 		public CyDialogDataList()
 		{
@@ -29,6 +31,15 @@ namespace Torvolio.CyGUI.Base
 		{
 			get { return parent; }
 			set { parent = value; }
+		}
+
+		/// <summary>
+		/// The file chunks of data objects this program does not know, which the diagnostics plug-in's
+		/// doc browser clears; null when there are none (no loader fills it yet).
+		/// </summary>
+		public Torvolio.PrilaZo.IO.FileChunkList DataBlackBox
+		{
+			get { return dataBlackBox; }
 		}
 
 		public new CyDialogData this[int index]

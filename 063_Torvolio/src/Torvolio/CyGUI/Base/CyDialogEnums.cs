@@ -78,7 +78,9 @@ namespace Torvolio.CyGUI.Base
 		SelectedPageDataObject,
 		SelectedPageDataParent,
 		AllPages,
-		EachDataObjectOnce
+		EachDataObjectOnce,
+		EditBaseObjectProperty,
+		ModifyReferencingOpenings
 	}
 
 	public enum TypeNameCase

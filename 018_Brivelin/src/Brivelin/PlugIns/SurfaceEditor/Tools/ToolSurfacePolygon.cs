@@ -1,13 +1,14 @@
 using System;
 using System.Collections.Generic;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Util;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using static Torvolio.CyMath.Util;
+using Torvolio.PlugIns.SurfaceEditor;
 
 namespace Brivelin.PlugIns.SurfaceEditor.Tools
 {
@@ -27,7 +28,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		/// </summary>
 		public ToolSurfacePolygon
 		(
-			Brivelin.CyCore.Document	doc,
+			Torvolio.CyCore.Document	doc,
 			BFoil						foil,
 			string						undoText,
 			Cursor						cursor,
@@ -83,7 +84,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 				this.CreateObject();
 
 				// Return that we are done.
-				return Tool.Result.IsDone;
+				return Tool.Result.Done;
 			}
 
 			return baseResult;
@@ -95,7 +96,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			// Add the point first?
-			if (base.TransferPoint(point) == ( Tool.Result.IsDone ) )
+			if (base.TransferPoint(point) == ( Tool.Result.Done ) )
 			{
 				// If we have enoug points add the object and return done
 				if ( this.Poly.Points.Count >= 2)
@@ -103,10 +104,10 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 					// A surface is created only once the polygon has at least two points.
 					this.CreateObject();
 
-					return Tool.Result.IsDone;
+					return Tool.Result.Done;
 				}								
 			}
-			return Tool.Result.IsRunning;
+			return Tool.Result.GoOn;
 		}
 
 		/// <summary>
@@ -142,14 +143,14 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		///  Creates the surface when the key input finishes the polygon.
 		/// </summary>
 		public override Result OnKeyDown(
-			object sender, System.Windows.Forms.KeyEventArgs e, Brivelin.CyCore.IViewMapGeo viewMap)
+			object sender, System.Windows.Forms.KeyEventArgs e, Torvolio.CyCore.IViewMapGeo viewMap)
 		{
 			// Pass to the base class
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Tool.Result.IsDone)
+			if (result == Tool.Result.Done)
 			{
 				CreateObject();
-				return Tool.Result.IsDone;
+				return Tool.Result.Done;
 			}
 			return result;
 		}
@@ -184,7 +185,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
             }
             shapeShapes.Add(new Poly3Ex(this.Poly));
 
-			SurfaceEditor.CreateSurface(this, shapeShapes, selectedobjects, referencePlane);
+			SurfaceEditor.InsertSurface(this, shapeShapes, selectedobjects, referencePlane);
 		}
 
 		/// <summary>

@@ -1,13 +1,14 @@
 using System;
 using System.Collections.Generic;
-using Brivelin.CyCore;
+using Torvolio.CyCore;
 
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo3D;
-using Brivelin.CyMath.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo3D;
+using Torvolio.CyMath.Collections;
+using Torvolio.PlugIns.SurfaceEditor;
 
 namespace Brivelin.PlugIns.SurfaceEditor.Tools
 {
@@ -27,7 +28,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		/// </summary>
 		public ToolSurfaceRectangle
 		(
-			Brivelin.CyCore.Document	doc,
+			Torvolio.CyCore.Document	doc,
 			BFoil						foil,
 			string						undoText,
 			Cursor						cursor
@@ -39,7 +40,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 			cursor,
 			ExclusiveMode.Edit,
 			2,
-			RectType.Rectangular
+			RectType.Rectangle
 		)
 		{
 			// This tool can be applied to foil parts in general.
@@ -90,7 +91,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			// Add the point first?
-			if (base.TransferPoint(point) == ( Tool.Result.IsDone ) )
+			if (base.TransferPoint(point) == ( Tool.Result.Done ) )
 			{
 				// If we have enoug points add the object and return done
 				if ( this.Points.Count >= 2)
@@ -116,12 +117,12 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 					Poly3ExList shapes = new Poly3ExList();
 					shapes.Add(new Poly3Ex(shape));
 	
-					SurfaceEditor.CreateSurface(this, shapes, selectedobjects, referencePlane);
+					SurfaceEditor.InsertSurface(this, shapes, selectedobjects, referencePlane);
 
-					return Tool.Result.IsDone;
+					return Tool.Result.Done;
 				}								
 			}
-			return Tool.Result.IsRunning;
+			return Tool.Result.GoOn;
 		}
 
 		/// <summary>

@@ -7,31 +7,31 @@ using Brivelin.PlugIns.SurfaceEditor.GridElements.PartsList;
 using Brivelin.PlugIns.SurfaceEditor.GridElements.Properties;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Elements.Surfaces;
-using Brivelin.CyAEC.Materials;
-using Brivelin.CyCore;
-using Brivelin.CyCore.CygDocuments;
-using Brivelin.CyCore.Grids;
-using Brivelin.CyCore.Hatchures;
-using Brivelin.CyCore.References;
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CySolid;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Attributes;
-using Brivelin.PrilaZo.Collections;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.CyVisu.Collections;
-using Brivelin.CyVisu.Public;
-using Brivelin.Preview;
-using Brivelin.CyCore.V2D;
-using Brivelin.CyCore.Graphics2D;
-using Brivelin.CyAEC.Geometry;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements.Surfaces;
+using Torvolio.CaltaRa.Materials;
+using Torvolio.CyCore;
+using Torvolio.CyCore.CygDocuments;
+using Torvolio.CyCore.Grids;
+using Torvolio.CyCore.Hatchures;
+using Torvolio.CyCore.References;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CySolid;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Attributes;
+using Torvolio.PrilaZo.Collections;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.CyVisu.Collections;
+using Torvolio.CyVisu.Public;
+using Torvolio.Preview;
+using Torvolio.CyCore.V2D;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CaltaRa.Geometry;
 using Brivelin.PlugIns.SurfaceEditor.GridElements.Elements.Parts;
 using System.Linq;
 using static Brivelin.PlugIns.SurfaceEditor.GridElements.Grid.GridUtilities;
@@ -52,7 +52,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
         private ParentGridPart _part;
         private ElementPartsGrid partsGrid;
         private string texture;
-        private BrivelinPreview _preview;
+        private TorvolioPreview _preview;
         private double _maxWidth;
         private double _maxHeight;
 
@@ -298,7 +298,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
                 this.Thickness = this._article.Depth;
             }
         }
-        [AssignableProperty(typeof(Brivelin.CyAEC.ResourceHelper), nameof(Brivelin.CyAEC.ResourceHelper.strTextureTransform), AssignablePropertyType.Color)]
+        [AssignableProperty(typeof(Torvolio.CaltaRa.ResourceHelper), nameof(Torvolio.CaltaRa.ResourceHelper.strTextureTransform), AssignablePropertyType.Color)]
         public override Transform3DList TextureTransformList => _transforms;
 
         internal bool HideFields
@@ -313,12 +313,12 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             }
         }
 
-        [AssignableProperty(typeof(Brivelin.CyAEC.ResourceHelper), nameof(Brivelin.CyAEC.ResourceHelper.strElementLineProps), AssignablePropertyType.Style)]
+        [AssignableProperty(typeof(Torvolio.CaltaRa.ResourceHelper), nameof(Torvolio.CaltaRa.ResourceHelper.strElementLineProps), AssignablePropertyType.Style)]
         public LineProperties ElementLineProps
         {
             get { return this._elementLineProps; }
         }
-        [AssignableProperty(typeof(Brivelin.CyAEC.ResourceHelper), nameof(Brivelin.CyAEC.ResourceHelper.strElementFillProps), AssignablePropertyType.Style)]
+        [AssignableProperty(typeof(Torvolio.CaltaRa.ResourceHelper), nameof(Torvolio.CaltaRa.ResourceHelper.strElementFillProps), AssignablePropertyType.Style)]
         public HatchFillProperties ElementFillProps
         {
             get
@@ -457,7 +457,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
 
         #region Other properties
 
-        public BrivelinPreview Preview3D
+        public TorvolioPreview Preview3D
         {
             get { return this._preview; }
             set { this._preview = value; }

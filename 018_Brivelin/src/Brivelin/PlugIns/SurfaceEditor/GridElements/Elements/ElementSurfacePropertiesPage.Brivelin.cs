@@ -5,100 +5,100 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
         private System.ComponentModel.IContainer components;
         private System.Windows.Forms.GroupBox grpElementDimensions;
         private System.Windows.Forms.CheckBox chkNoElement;
-        private Brivelin.CyGUI.Controls.NumericEditor numArea;
+        private Torvolio.CyGUI.Controls.NumericEditor numArea;
         private System.Windows.Forms.Label lblArea;
         private System.Windows.Forms.Label lblTranslation;
-        private Brivelin.CyGUI.Controls.NumericEditor numOffset;
-        private Brivelin.CyGUI.Controls.NumericEditor numHeight;
-        private Brivelin.CyGUI.Controls.NumericEditor numWidth;
+        private Torvolio.CyGUI.Controls.NumericEditor numOffset;
+        private Torvolio.CyGUI.Controls.NumericEditor numHeight;
+        private Torvolio.CyGUI.Controls.NumericEditor numWidth;
         private System.Windows.Forms.Label lblHeight;
         private System.Windows.Forms.Label lblWidth;
         private System.Windows.Forms.GroupBox grpSubElement;
         private System.Windows.Forms.Label lblElementTexture;
-        private Brivelin.CyCore.Graphics3D.TextureTransformSelector fieldTextureTransformSelector;
-        private Brivelin.CyAEC.Materials.AECMaterialSelector aecFieldMaterialSelector;
+        private Torvolio.CyCore.Graphics3D.TextureTransformSelector fieldTextureTransformSelector;
+        private Torvolio.CaltaRa.Materials.AECMaterialSelector aecFieldMaterialSelector;
         private System.Windows.Forms.Label label5;
         private System.Windows.Forms.Label lblElementBorderUpper;
-        private Brivelin.CyGUI.Controls.NumericEditor numFieldBorderTop;
+        private Torvolio.CyGUI.Controls.NumericEditor numFieldBorderTop;
         private System.Windows.Forms.Label lblElementBorderLower;
-        private Brivelin.CyGUI.Controls.NumericEditor numFieldBorderBottom;
+        private Torvolio.CyGUI.Controls.NumericEditor numFieldBorderBottom;
         private System.Windows.Forms.Label lblElementFieldRightBorder;
-        private Brivelin.CyGUI.Controls.NumericEditor numFieldBorderRight;
+        private Torvolio.CyGUI.Controls.NumericEditor numFieldBorderRight;
         private System.Windows.Forms.Label lblFieldLeftBorder;
-        private Brivelin.CyGUI.Controls.NumericEditor numFieldBorderLeft;
+        private Torvolio.CyGUI.Controls.NumericEditor numFieldBorderLeft;
         private System.Windows.Forms.Label lblRowsCount;
         private System.Windows.Forms.Label label4;
         private System.Windows.Forms.Label label3;
-        private Brivelin.CyGUI.Controls.NumericEditor numRowsCount;
-        private Brivelin.CyGUI.Controls.NumericEditor numFieldHeight;
-        private Brivelin.CyGUI.Controls.NumericEditor numFieldWidth;
+        private Torvolio.CyGUI.Controls.NumericEditor numRowsCount;
+        private Torvolio.CyGUI.Controls.NumericEditor numFieldHeight;
+        private Torvolio.CyGUI.Controls.NumericEditor numFieldWidth;
         private System.Windows.Forms.Label lblNumberColumns;
-        private Brivelin.CyGUI.Controls.NumericEditor numColumnsCount;
+        private Torvolio.CyGUI.Controls.NumericEditor numColumnsCount;
         private System.Windows.Forms.TabControl tabControlPreview;
         private System.Windows.Forms.TabPage tab2D;
         private System.Windows.Forms.TabPage tab3D;
         private System.Windows.Forms.Label label10;
-        private Brivelin.CyCore.V2D.FrontViewForm frontViewForm;
+        private Torvolio.CyCore.V2D.FrontViewForm frontViewForm;
         private System.Windows.Forms.GroupBox grpGrid;
         private System.Windows.Forms.Label label1;
-        private Brivelin.CyGUI.Controls.NumericEditor numBorderLeft;
+        private Torvolio.CyGUI.Controls.NumericEditor numBorderLeft;
         private System.Windows.Forms.Label label2;
-        private Brivelin.CyGUI.Controls.NumericEditor numBorderRight;
+        private Torvolio.CyGUI.Controls.NumericEditor numBorderRight;
         private System.Windows.Forms.Label lblRowDistanceLeft;
-        private Brivelin.CyGUI.Controls.NumericEditor numBorderTop;
+        private Torvolio.CyGUI.Controls.NumericEditor numBorderTop;
         private System.Windows.Forms.Label lblDistanceRight;
-        private Brivelin.CyGUI.Controls.NumericEditor numBorderBottom;
-        private Brivelin.Preview.BrivelinPreview brivelinPreview;
+        private Torvolio.CyGUI.Controls.NumericEditor numBorderBottom;
+        private Torvolio.Preview.TorvolioPreview brivelinPreview;
 
         private void InitializeComponent()
         {
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(Brivelin.PlugIns.SurfaceEditor.GridElements.Elements.ElementSurfacePropertiesPage));
             this.grpElementDimensions = new System.Windows.Forms.GroupBox();
             this.chkNoElement = new System.Windows.Forms.CheckBox();
-            this.numArea = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numArea = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblArea = new System.Windows.Forms.Label();
             this.lblTranslation = new System.Windows.Forms.Label();
-            this.numOffset = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.numHeight = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.numWidth = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numOffset = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.numHeight = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.numWidth = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblHeight = new System.Windows.Forms.Label();
             this.lblWidth = new System.Windows.Forms.Label();
             this.grpSubElement = new System.Windows.Forms.GroupBox();
             this.lblElementTexture = new System.Windows.Forms.Label();
-            this.fieldTextureTransformSelector = new Brivelin.CyCore.Graphics3D.TextureTransformSelector();
-            this.aecFieldMaterialSelector = new Brivelin.CyAEC.Materials.AECMaterialSelector();
+            this.fieldTextureTransformSelector = new Torvolio.CyCore.Graphics3D.TextureTransformSelector();
+            this.aecFieldMaterialSelector = new Torvolio.CaltaRa.Materials.AECMaterialSelector();
             this.label5 = new System.Windows.Forms.Label();
             this.lblElementBorderUpper = new System.Windows.Forms.Label();
-            this.numFieldBorderTop = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numFieldBorderTop = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblElementBorderLower = new System.Windows.Forms.Label();
-            this.numFieldBorderBottom = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numFieldBorderBottom = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblElementFieldRightBorder = new System.Windows.Forms.Label();
-            this.numFieldBorderRight = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numFieldBorderRight = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblFieldLeftBorder = new System.Windows.Forms.Label();
-            this.numFieldBorderLeft = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numFieldBorderLeft = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblRowsCount = new System.Windows.Forms.Label();
             this.label4 = new System.Windows.Forms.Label();
             this.label3 = new System.Windows.Forms.Label();
-            this.numRowsCount = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.numFieldHeight = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.numFieldWidth = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numRowsCount = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.numFieldHeight = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.numFieldWidth = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblNumberColumns = new System.Windows.Forms.Label();
-            this.numColumnsCount = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numColumnsCount = new Torvolio.CyGUI.Controls.NumericEditor();
             this.tabControlPreview = new System.Windows.Forms.TabControl();
             this.tab2D = new System.Windows.Forms.TabPage();
-            this.frontViewForm = new Brivelin.CyCore.V2D.FrontViewForm();
+            this.frontViewForm = new Torvolio.CyCore.V2D.FrontViewForm();
             this.tab3D = new System.Windows.Forms.TabPage();
-            this.brivelinPreview = new Brivelin.Preview.BrivelinPreview();
+            this.brivelinPreview = new Torvolio.Preview.TorvolioPreview();
             this.label10 = new System.Windows.Forms.Label();
             this.grpGrid = new System.Windows.Forms.GroupBox();
             this.label1 = new System.Windows.Forms.Label();
-            this.numBorderLeft = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numBorderLeft = new Torvolio.CyGUI.Controls.NumericEditor();
             this.label2 = new System.Windows.Forms.Label();
-            this.numBorderRight = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numBorderRight = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblRowDistanceLeft = new System.Windows.Forms.Label();
-            this.numBorderTop = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numBorderTop = new Torvolio.CyGUI.Controls.NumericEditor();
             this.lblDistanceRight = new System.Windows.Forms.Label();
-            this.numBorderBottom = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.numBorderBottom = new Torvolio.CyGUI.Controls.NumericEditor();
             this.grpElementDimensions.SuspendLayout();
             ((System.ComponentModel.ISupportInitialize)(this.numArea)).BeginInit();
             ((System.ComponentModel.ISupportInitialize)(this.numOffset)).BeginInit();
@@ -154,7 +154,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             this.numArea.MaxValue = 1000000D;
             this.numArea.MinValue = -100D;
             this.numArea.Name = "numArea";
-            this.numArea.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             // 
             // lblArea
             // 
@@ -172,7 +172,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numOffset, "numOffset");
             this.numOffset.MinValue = -100D;
             this.numOffset.Name = "numOffset";
-            this.numOffset.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numOffset.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             // 
             // numHeight
             // 
@@ -181,7 +181,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MaxValue = 3.5D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             // 
             // numWidth
             // 
@@ -190,7 +190,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.MaxValue = 3.5D;
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             // 
             // lblHeight
             // 
@@ -255,7 +255,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numFieldBorderTop, "numFieldBorderTop");
             this.numFieldBorderTop.Name = "numFieldBorderTop";
             this.numFieldBorderTop.Value = 0D;
-            this.numFieldBorderTop.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numFieldBorderTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numFieldBorderTop.ValueChanging += new System.EventHandler(this.c);
             // 
             // lblElementBorderLower
@@ -269,7 +269,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numFieldBorderBottom, "numFieldBorderBottom");
             this.numFieldBorderBottom.Name = "numFieldBorderBottom";
             this.numFieldBorderBottom.Value = 0D;
-            this.numFieldBorderBottom.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numFieldBorderBottom.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numFieldBorderBottom.ValueChanging += new System.EventHandler(this.c);
             // 
             // lblElementFieldRightBordre
@@ -283,7 +283,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numFieldBorderRight, "numFieldBorderRight");
             this.numFieldBorderRight.Name = "numFieldBorderRight";
             this.numFieldBorderRight.Value = 0D;
-            this.numFieldBorderRight.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numFieldBorderRight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numFieldBorderRight.ValueChanging += new System.EventHandler(this.c);
             // 
             // lblFieldleftBorder
@@ -297,7 +297,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numFieldBorderLeft, "numFieldBorderLeft");
             this.numFieldBorderLeft.Name = "numFieldBorderLeft";
             this.numFieldBorderLeft.Value = 0D;
-            this.numFieldBorderLeft.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numFieldBorderLeft.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numFieldBorderLeft.ValueChanged += new System.EventHandler(this.c);
             this.numFieldBorderLeft.VisibleChanged += new System.EventHandler(this.c);
             // 
@@ -332,7 +332,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numFieldHeight, "numFieldHeight");
             this.numFieldHeight.MaxValue = 3.5D;
             this.numFieldHeight.Name = "numFieldHeight";
-            this.numFieldHeight.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numFieldHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numFieldHeight.ValueChanged += new System.EventHandler(this.OnFieldSizeChanged);
             // 
             // numFieldWidth
@@ -341,7 +341,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numFieldWidth, "numFieldWidth");
             this.numFieldWidth.MaxValue = 3.5D;
             this.numFieldWidth.Name = "numFieldWidth";
-            this.numFieldWidth.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numFieldWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numFieldWidth.ValueChanged += new System.EventHandler(this.OnFieldSizeChanged);
             // 
             // lblNumberColumns
@@ -400,11 +400,11 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             this.brivelinPreview.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.brivelinPreview.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.brivelinPreview.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.brivelinPreview.BackgroundMode = Brivelin.CyVisu.Public.BackgroundMode.BLACK;
+            this.brivelinPreview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.BLACK;
             this.brivelinPreview.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.brivelinPreview.BackpicURL = "";
             this.brivelinPreview.CurrentObject = null;
-            this.brivelinPreview.DisplayMode = Brivelin.CyVisu.Public.DisplayMode.Phong;
+            this.brivelinPreview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Phong;
             resources.ApplyResources(this.brivelinPreview, "brivelinPreview");
             this.brivelinPreview.DrawSnapGhost = true;
             this.brivelinPreview.FixedLineColor = System.Drawing.Color.Black;
@@ -422,7 +422,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             this.brivelinPreview.Ortho = false;
             this.brivelinPreview.PhiPsiLocked = false;
             this.brivelinPreview.PickRadius = 7.5D;
-            this.brivelinPreview.RayAntialias = Brivelin.Preview.AntialiasMode.Good;
+            this.brivelinPreview.RayAntialias = Torvolio.Preview.AntialiasMode.Good;
             this.brivelinPreview.ShowFaceNormals = false;
             this.brivelinPreview.ShowVertexNormals = false;
             this.brivelinPreview.SnapEditing = false;
@@ -433,7 +433,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             this.brivelinPreview.SnapPointsVisible = false;
             this.brivelinPreview.SnapPointTransparency = 0.25D;
             this.brivelinPreview.SnapRadius = 0.3D;
-            this.brivelinPreview.SnapsOn = Brivelin.CyVisu.Public.SnapFlags.SNAP_FOCUSSED_ONLY;
+            this.brivelinPreview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SNAP_FOCUSSED_ONLY;
             this.brivelinPreview.TextureBasePath = "";
             this.brivelinPreview.UIEnabled = true;
             this.brivelinPreview.ViewLocked = false;
@@ -478,7 +478,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numBorderLeft, "numBorderLeft");
             this.numBorderLeft.Name = "numBorderLeft";
             this.numBorderLeft.Value = 0D;
-            this.numBorderLeft.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numBorderLeft.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numBorderLeft.ValueChanging += new System.EventHandler(this.d);
             // 
             // label2
@@ -492,7 +492,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numBorderRight, "numBorderRight");
             this.numBorderRight.Name = "numBorderRight";
             this.numBorderRight.Value = 0D;
-            this.numBorderRight.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numBorderRight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numBorderRight.ValueChanging += new System.EventHandler(this.d);
             // 
             // lblRowdistanceLeft
@@ -506,7 +506,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numBorderTop, "numBorderTop");
             this.numBorderTop.Name = "numBorderTop";
             this.numBorderTop.Value = 0D;
-            this.numBorderTop.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numBorderTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numBorderTop.ValueChanging += new System.EventHandler(this.d);
             this.numBorderTop.ValueChanged += new System.EventHandler(this.d);
             // 
@@ -521,7 +521,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.GridElements.Elements
             resources.ApplyResources(this.numBorderBottom, "numBorderBottom");
             this.numBorderBottom.Name = "numBorderBottom";
             this.numBorderBottom.Value = 0D;
-            this.numBorderBottom.ValueType = Brivelin.CyGUI.Controls.NumericValueType.Locked;
+            this.numBorderBottom.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Locked;
             this.numBorderBottom.ValueChanging += new System.EventHandler(this.d);
             this.numBorderBottom.ValueChanged += new System.EventHandler(this.d);
             // 

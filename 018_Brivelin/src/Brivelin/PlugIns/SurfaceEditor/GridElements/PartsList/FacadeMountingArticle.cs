@@ -2,8 +2,8 @@ using System;
 using System.Data;
 using System.Runtime.Serialization;
 
-using Brivelin.CyCore;
-using Brivelin.PrilaZo.Attributes;
+using Torvolio.CyCore;
+using Torvolio.PrilaZo.Attributes;
 
 namespace Brivelin.PlugIns.SurfaceEditor.GridElements.PartsList
 {

@@ -1,0 +1,35 @@
+using System;
+using System.Drawing;
+using System.Resources;
+
+namespace Torvolio.PlugIns.Diagnostics
+{
+	/// <summary>
+	/// Static access to the plug-in's string, image and GUID resources.
+	/// </summary>
+	public sealed class ResourceHelper
+	{
+		private static readonly ResourceManager strings = Brivelin.PlugIns.Diagnostics.Resources.Strings.ResourceManager;
+		private static readonly ResourceManager images =
+			new ResourceManager("Torvolio.PlugIns.Diagnostics.Resources.Images", typeof(ResourceHelper).Assembly);
+		private static readonly ResourceManager guids =
+			new ResourceManager("Torvolio.PlugIns.Diagnostics.Resources.Guids", typeof(ResourceHelper).Assembly);
+
+		public static string GetString(string name)
+		{
+			return strings.GetString(name);
+		}
+
+		/// <summary>A new bitmap the caller owns; null when the resource holds no image of the name.</summary>
+		public static Bitmap LoadBitmap(string name)
+		{
+			Image image = images.GetObject(name) as Image;
+			return image != null ? new Bitmap(image) : null;
+		}
+
+		public static Guid GetGuid(string name)
+		{
+			return new Guid(guids.GetString(name));
+		}
+	}
+}
