@@ -373,7 +373,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                 {
                     CyCore.BaseObject aec_element = (CyCore.BaseObject)wall;
 
-                    aec_element.FireAppliedData(new CyCore.AppliedDataEventArgs(aec_element.Properties));
+                    aec_element.FireAppliedData(new CyCore.AppliedDataEventArgs(aec_element.Properties, null));
                 }
 
                 doc.FinalizeUpdate(list1, new_list);

@@ -116,10 +116,10 @@ namespace Torvolio.PlugIns.ConstructionalParts
 						Point mV = ((IViewMap)viewMap).WCtoDC((Vector3)(startPoint + tool.BaseAxis * maxDist));
 
 						drawing.DrawLine(mV, toolPoint);
-						Vector2 c1;
-						Vector2 c2;
+						Vector2 c1 = new Vector2();
+						Vector2 c2 = new Vector2();
 						// The arc radius is 75% of the pointer's distance from the start point.
-						new Circle2(new Vector2(startPoint.x, startPoint.y), maxDist * 0.75).GetCorners(out c1, out c2);
+						new Circle2(new Vector2(startPoint.x, startPoint.y), maxDist * 0.75).GetCorners(ref c1, ref c2);
 						Point cPix1 = ((IViewMap)viewMap).WCtoDC(new Vector3(c1));
 						Point cPix2 = ((IViewMap)viewMap).WCtoDC(new Vector3(c2));
 						Point startPointPix = mV;

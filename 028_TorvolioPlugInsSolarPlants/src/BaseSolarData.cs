@@ -137,8 +137,8 @@ namespace Torvolio.PlugIns.SolarPlants
             // its Pu(), -Y is kept.
             Vector3 northDir = new Vector3(Vector3.negativeUnitY);
             BNorthArrow northArrow = BNorthArrow.FindNorthArrow(objectDocument);
-            if (northArrow != null && northArrow.Pu() != null)
-                northDir.RotateZ(-northArrow.Pu().Rotation);
+            if (northArrow != null && northArrow.Props != null)
+                northDir.RotateZ(-northArrow.Props.Rotation);
 
             // Only elements placed directly on a foil in the document group are collected. Objects
             // outside foils are ignored.

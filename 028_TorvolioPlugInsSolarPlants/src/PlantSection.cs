@@ -251,7 +251,8 @@ namespace Torvolio.PlugIns.SolarPlants
 			{
 				// The module rows run along Grid.DirX; turning that direction by -90 degrees gives
 				// the direction the modules face.
-				Vector3 solarLines = new Vector3(solarArea.Props.Grid.DirX).RotatedZ(-Math.PI / 2.0);
+				Vector3 solarLines = new Vector3(solarArea.Props.Grid.DirX);
+				solarLines.RotateZ(-Math.PI / 2.0);
 
 				this.azimuth = Util.Abs(dirSouth.GetAngleTo(solarLines));
 				while (this.azimuth > Math.PI)

@@ -284,7 +284,7 @@ namespace Torvolio.PlugIns.SolarPlants
 					bool hasModule = plantProps.GridFieldHasModule(i, j);
 					bool hasLeftField = i > 0 && plantProps.GridFieldHasModule(i - 1, j);
 					bool hasRightField = (plantProps.CountX) > (i + 1) && plantProps.GridFieldHasModule(i + 1, j);
-					bool hasUpFiedl = plantProps.CountY > (j + 1) && plantProps.GridFieldHasModule(i, j + 1) && !FindInvalidField(i, j + 1);
+					bool hasUpFiedl = plantProps.CountY > (j + 1) && plantProps.GridFieldHasModule(i, j + 1) && !FindInvalidField(new[] { i, j + 1 });
 					bool hasDownField = j > 0 && plantProps.GridFieldHasModule(i, j - 1);
 					double pos1 = plantProps.GetGridFieldCenter(panelProps, i, j).y - panelProps.Height / 2;
 					double pos2 = plantProps.GetGridFieldCenter(panelProps, i, j).y + panelProps.Height / 2 + plantProps.DistanceY;
@@ -565,7 +565,7 @@ namespace Torvolio.PlugIns.SolarPlants
 						// invalid and skipped.
 						if (numAnchh >= curRafters.Count)
 						{
-							AddInvalidField(i, j);
+							AddInvalidField(new[] { i, j });
 
 							field.IsVirtual = true;
 							continue;

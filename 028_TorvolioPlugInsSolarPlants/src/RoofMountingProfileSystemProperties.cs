@@ -709,9 +709,26 @@ namespace Torvolio.PlugIns.SolarPlants
 				// Flags the plant when its maximum anchor span is shorter than one rafter gap.
 				if (plant.PlantProps.MountingData.MaxAnchorDistanceHori < rafterDistance)
 				{
-					InvalidFlags += (int)(InvalidFlags.NoValidStandardDistance);
+					InvalidFlags += (int)(InvalidFlags.RafterDistance);
 				}
 			}
+		}
+
+		/// <summary>
+		/// Gives the values that a load left empty (a missing entry skips all later ones) their
+		/// defaults, as the constructor sets them.
+		/// </summary>
+		private void SetDefault(BaseSolarPlant plant)
+		{
+			if (plant == null)
+				return;
+			profileId = profileId ?? DEFAULT_PROFILE_ID;
+			crossProfileId = crossProfileId ?? DEFAULT_CROSS_PROFILE_ID;
+			clampId = clampId ?? DEFAULT_CLAMP_ID;
+			midClampId = midClampId ?? DEFAULT_MID_CLAMP_ID;
+			crossClampId = crossClampId ?? DEFAULT_CROSS_CLAMP_ID;
+			if (mountingSystem == null)
+				mountingSystem = SolarPlants.AssemblySystems.OfType<RoofMountingProfileSystem>().FirstOrDefault();
 		}
 
 		public override void OnDeserializationFinished()
@@ -724,7 +741,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			if (plant != null)
 			{
 				SolarPlantPartsListProperties pProps = parentPlant.Properties.GetTypedObject(typeof(SolarPlantPartsListProperties)) as SolarPlantPartsListProperties;
-				PartsListCreator.CreatePartsList(parentPlant.PlantProps, this, pProps);
+				PartsListCreator.UpdatePartsList(parentPlant.PlantProps, this, pProps);
 			}
 		}
 	}

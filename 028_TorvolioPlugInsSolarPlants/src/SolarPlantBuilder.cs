@@ -71,17 +71,17 @@ namespace Torvolio.PlugIns.SolarPlants
                     plant.Transformation.RotateZ(plant.RefNormalRotationZ);
                     plant.Transformation.Move(boundingPoly.GetCenter());
 
-                    // With a given size the grid is CountX by CountY, and the IsSolarPanel flag is
+                    // With a given size the grid is CountX by CountY, and the UserNoElement flag is
                     // cleared from every cell in it, leaving only the cells set below flagged.
                     for (int i = 0; i < plantProps.CountX; i++)
                     {
                         for (int j = 0; j < plantProps.CountY; j++)
                         {
                             int cellValue = (int)plantProps.MountingGrid[i, j];
-                            if (FlagSet.AnyFlagsSet(cellValue, MountingGridFieldFlags.IsSolarPanel))
+                            if (FlagSet.AnyFlagsSet(cellValue, MountingGridFieldFlags.UserNoElement))
                             {
-                                // Remove IsSolarPanel flag from each cell
-                                FlagSet.RemoveFlag(ref cellValue, (int)MountingGridFieldFlags.IsSolarPanel);
+                                // Remove UserNoElement flag from each cell
+                                FlagSet.RemoveFlag(ref cellValue, (int)MountingGridFieldFlags.UserNoElement);
                                 plantProps.MountingGrid[i, j] = (MountingGridFieldFlags)cellValue;
                             }
                         }
@@ -90,12 +90,12 @@ namespace Torvolio.PlugIns.SolarPlants
                     if (numberOfModulesToRemove > 0)
                     {
                         // Grid cells from index (width - numberOfModulesToRemove) to the last
-                        // index in the first column get the IsSolarPanel flag back; with width 6
+                        // index in the first column get the UserNoElement flag back; with width 6
                         // and 2 to remove, cells [4,0] and [5,0] are flagged. A count above the
                         // grid width gives a negative start index and throws.
                         for (int i = plantProps.MountingGrid.GetLength(0) - numberOfModulesToRemove; i < plantProps.MountingGrid.GetLength(0); i++)
                         {
-                            plantProps.MountingGrid[i, 0] = MountingGridFieldFlags.IsSolarPanel;
+                            plantProps.MountingGrid[i, 0] = MountingGridFieldFlags.UserNoElement;
                         }
                     }
                 }
@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
                 var area = new BaseSolarArea(doc, flatPlantListProps);
 
-                SolarPlants.CurrentFlatSystemPath = SolarPlants.GenericFlatSystemPath;
+                SolarPlants.CurrentFlatSystemPath = SolarPlants.SetCustomViewArgument;
                 area.Props.ModuleType = SolarPlants.CurrentFlatSystemPath;
                 doc.Insert(area, Application.ActiveFoil, string.Empty);
 
@@ -175,7 +175,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
                 GenericFlatProperties newAreaBaseProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseSolarArea), 0).GetTypedObject(typeof(GenericFlatProperties)) as GenericFlatProperties ??
                                                            new GenericFlatProperties(typeof(BaseSolarArea), 0);
-                area.SetAreaProperties(newAreaBaseProps);
+                area.AddPlantPropsToRows(newAreaBaseProps);
 
                 SolarModulRowProperties rowProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex).GetTypedObject(typeof(SolarModulRowProperties)) as SolarModulRowProperties ??
                                                    new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex);
@@ -201,7 +201,7 @@ namespace Torvolio.PlugIns.SolarPlants
                 // origin is the contour's smallest X and smallest Y, which need not be a point of
                 // the contour.
                 var plane = solarAreaProps.Contour[0].GetPolygonPlane() ?? Plane.planeXY;
-                var origin = plane.GetPointInPlane(left, bottom);
+                var origin = new Vector3(left, bottom, plane.GetZHeightAt(left, bottom));
 
                 // A caller-given grid position and axes are used only if all three are provided;
                 // otherwise the grid starts at the fallback origin with the X and Y axes.

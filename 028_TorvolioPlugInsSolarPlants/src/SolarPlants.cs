@@ -1014,7 +1014,7 @@ namespace Torvolio.PlugIns.SolarPlants
             {
                 Application.MDIParent.InvokeToolClickEvent(Guids.SolarCategory);
             }
-            Tool toolPropertyBasePoint = new ToolBasePointOfInsertion(view.Document,
+            Tool toolPropertyBasePoint = new GridTools.GridOriginTool(view.Document,
                 view.ActiveFoil, eCursorGridOriginType.setOrigin);
             view.Document.ToolStack.Push(toolPropertyBasePoint, false);
 
@@ -1034,7 +1034,7 @@ namespace Torvolio.PlugIns.SolarPlants
             {
                 Application.MDIParent.InvokeToolClickEvent(Guids.SolarCategory);
             }
-            Tool toolPropertyBasePoint = new ToolBasePointOfInsertion(view.Document,
+            Tool toolPropertyBasePoint = new GridTools.GridOriginTool(view.Document,
                 view.ActiveFoil, eCursorGridOriginType.rotateOrigin);
             view.Document.ToolStack.Push(toolPropertyBasePoint, false);
 
@@ -2192,6 +2192,62 @@ namespace Torvolio.PlugIns.SolarPlants
         private static void RelocateWidget()
         {
             solarWidget?.Relocate();
+        }
+
+        /// <summary>
+        /// Sub-type of the base properties list under BaseSolarArea that holds the stored row
+        /// defaults (SolarModulRowProperties); the area defaults use list 0 and are picked from it
+        /// by type.
+        /// </summary>
+        internal const int RowPropertiesIndex = 0;
+
+        /// <summary>
+        /// Folder below the plug-in data folder that holds the stand models of the flat systems.
+        /// </summary>
+        internal const string StandsFolder = "Stands";
+
+        /// <summary>
+        /// The plug-in's configuration category; the module filters of the flat systems follow it.
+        /// </summary>
+        internal static CyConfigCategory InstantiationMode
+        {
+            get { return PlugInConfigCategory; }
+        }
+
+        /// <summary>
+        /// Returns the world matrix of the (centred) module node, or the identity when it has none.
+        /// </summary>
+        internal static Matrix4 GetObjectMatrix(ISceneNode sceneNode)
+        {
+            Transform3D transform = sceneNode?.WorldTransform;
+            return transform != null ? new Matrix4(transform.Matrix) : new Matrix4(Matrix4.identityMatrix);
+        }
+
+        /// <summary>
+        /// Counts the drawable nodes of a module scene (the node itself and all its descendants).
+        /// </summary>
+        internal static int GetRenderableObjects2(ISceneNode sceneNode)
+        {
+            if (sceneNode == null)
+            {
+                return 0;
+            }
+
+            int count = sceneNode.Drawable ? 1 : 0;
+            for (int i = 0; i < sceneNode.ChildCount; i++)
+            {
+                count += GetRenderableObjects2(sceneNode.GetChild(i));
+            }
+            return count;
+        }
+
+        /// <summary>
+        /// Debug builds note each plant update in the log; release builds drop the call.
+        /// </summary>
+        [System.Diagnostics.Conditional("DEBUG")]
+        internal static void DebugSave(BaseSolarPlant solarPlant)
+        {
+            Logging.Log(solarPlant, "Solar plant updated: " + solarPlant?.ObjectGuid, LoggingType.Information);
         }
 
         internal static string CurrentFlatSystemPath

@@ -286,6 +286,14 @@ namespace Torvolio.CyCore
       /// Raise ActiveViewChanged event.
       /// </summary>
       /// <param name="args"></param>
+      /// <summary>
+      /// Raises ActiveViewChanged for a view a plug-in activated itself.
+      /// </summary>
+      public void FireActiveViewChanged(ViewEventArgs args)
+      {
+         OnActiveViewChanged(args);
+      }
+
       internal void OnActiveViewChanged(ViewEventArgs args)
       {
          if (ActiveViewChanged != null)

@@ -22,5 +22,7 @@ namespace Torvolio.CyCore
 		ViewSettings,
 		Wait,
 		reasonAccu,
+        /// <summary>Only the temporary (cursor) display changes; the document stays as it is.</summary>
+        TemporaryOnly,
 	}
 }

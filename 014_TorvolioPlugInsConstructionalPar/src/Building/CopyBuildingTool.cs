@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 					lastTransferPoint = new Vector3(translationStart);
 					// For a new or changed project the outline cursor draws the hull, since the
 					// objects are not shown in the target document.
-					this.cursor = ((!settings.NewProject && !settings.ChangeProject) ? (Torvolio.CyCore.Cursors.Cursor)new CursorBaseObject(this, objectsToCopy, translationStart) : new NewCursor(this, objectsToCopy, translationStart, convexHull, 0.0));
+					this.cursor = ((!settings.NewProject && !settings.ChangeProject) ? (Torvolio.CyCore.Cursors.Cursor)new CursorBaseObject(this, objectsToCopy, translationStart) : new Torvolio.PlugIns.ConstructionalParts.Cursors.ContourCursor(this, objectsToCopy, translationStart, convexHull, 0.0));
 				}
 				else
 				{
@@ -120,7 +120,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				}
 				if (!withReferencePoint)
 				{
-					optionsControl = new ToolMoveBuildingOptionsControl(this, withCopyOption: false, withAddOption: false, withMoveOption: true);
+					optionsControl = new ToolMoveBuildingOptionsControl(this, false, false, true);
 					optionsControl.FocusMe = false;
 				}
 			}
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			if (translationStart == (Vector3)null)
 			{
 				translationStart = new Vector3(currentPoint);
-				optionsControl = new ToolMoveBuildingOptionsControl(this, withCopyOption: false, withAddOption: false, withMoveOption: true);
+				optionsControl = new ToolMoveBuildingOptionsControl(this, false, false, true);
 				optionsControl.FocusMe = false;
 				cursor = new CursorBaseObject(this, objectsToCopy, translationStart);
 				UpdateAllViews(ViewUpdateReason.InvalidateView);
@@ -268,7 +268,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 					StoryProperties storyProperties = new StoryProperties();
 					storyProperties.CopyValuesFrom(story.Props);
 					storyProperties.Parent = bBuilding;
-					BStory bStory = new BStory(settings.TargetDoc, bBuilding, storyProperties, storyProperties.Level);
+					BStory bStory = new BStory(settings.TargetDoc, bBuilding, storyProperties, storyProperties.Level, false);
 					bBuilding.AddStory(bStory);
 					settings.TargetDoc.Insert(bStory, bBuilding.Foil);
 					foreach (IBaseObject storyFoil in story.Foils.BaseObjectList)
@@ -353,7 +353,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 							if (copiedObject is BMeasure bMeasure)
 							{
 								bMeasure.Document = settings.TargetDoc;
-								bMeasure.InsertLines();
+								bMeasure.InsertLines(Document.UndoMode.None);
 							}
 						}
 					}
@@ -405,15 +405,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 					}
 				}
 				// Referring areas are left out of the move and follow the objects they reference.
-				settings.TargetDoc.MoveObjects(objectsToCopy, vector3List, addRef: false);
+				settings.TargetDoc.MoveObjects(objectsToCopy, vector3List, false);
 				foreach (IBaseObject item in objectsToCopy)
 				{
 					if (item is BMeasure movedMeasure)
 					{
 						// Measure lines are rebuilt so they match the moved geometry.
-						movedMeasure.RemoveLines();
+						movedMeasure.RemoveLines(Document.UndoMode.None);
 						movedMeasure.CreateLines();
-						movedMeasure.InsertLines();
+						movedMeasure.InsertLines(Document.UndoMode.None);
 					}
 				}
 			}

@@ -155,7 +155,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 }
 
                 // The level difference lets the cursor preview show the storey at its new height.
-                this.cursor = new CopyStoryCursor(this, objectsToCopy, startPoint, poly, settings.NewLevel-this.settings.Level);
+                this.cursor = new Torvolio.PlugIns.ConstructionalParts.Cursors.ContourCursor(this, objectsToCopy, startPoint, poly, settings.NewLevel-this.settings.Level);
 
                 lastTransferPoint = new Vector3(startPoint);
 

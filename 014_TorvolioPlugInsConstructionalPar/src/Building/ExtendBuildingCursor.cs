@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         // Only direct roof sections are searched (second argument false), and only
                         // an edge with at least one end inside is drawn.
                         var list = roof.FindChildren(typeof(BaseRoofSection), false);
-                        using (var enumerator2 = list.GetEnumerator())
+                        var enumerator2 = list.GetEnumerator();
                         {
                             while (enumerator2.MoveNext())
                             {
@@ -317,7 +317,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                             else if (baseObject2 is BaseRoof roof)
                             {
                                 var list = roof.FindChildren(typeof(BaseRoofSection), false);
-                                using (var enumerator3 = list.GetEnumerator())
+                                var enumerator3 = list.GetEnumerator();
                                 {
                                     while (enumerator3.MoveNext())
                                     {

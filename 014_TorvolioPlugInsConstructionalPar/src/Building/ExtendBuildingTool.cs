@@ -330,7 +330,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         }
                     }
 
-                    document.ReshapeObjects(baseObjectCollList, list, true);
+                    for (int i = 0; i < baseObjectCollList.Count; i++)
+                        document.ReshapeObject((BaseObject)baseObjectCollList[i], list[i], true);
                 }
                 finally
                 {

@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             {
                 // The mirror direction is the axis direction again, obtained by turning the normal
                 // back to the right.
-                this.document.MirrorObjects(this.sourceObjects, this.referencePoint, new Vector3(new Vector2(this.baseAxis).PerpendicularedRight()), this.baseAxis, true);
+                this.document.MirrorObjects(this.sourceObjects, this.referencePoint, this.baseAxis, true);
             }
             finally
             {
@@ -316,7 +316,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 }
 
                 // Unlike MirrorLocal, the last argument is false here.
-                this.document.MirrorObjects(this.sourceObjects, this.referencePoint, new Vector3(new Vector2(this.baseAxis).PerpendicularedRight()), this.baseAxis, false);
+                this.document.MirrorObjects(this.sourceObjects, this.referencePoint, this.baseAxis, false);
 
                 foreach (var newObject in this.sourceObjects)
                 {

@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 {
                     this.startPoint = new Vector3(contour.GetCenter());
                     this.lastTransferPoint = new Vector3(this.startPoint);
-                    this.cursor = new StoryMovementCursor(this, this.objects, this.startPoint, contour, 0);
+                    this.cursor = new Torvolio.PlugIns.ConstructionalParts.Cursors.ContourCursor(this, this.objects, this.startPoint, contour, 0);
 
                     foreach (var point in contour.Points)
                     {

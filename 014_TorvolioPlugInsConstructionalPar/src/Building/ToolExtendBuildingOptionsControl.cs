@@ -302,7 +302,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         /// </summary>
         private void InitializeComponent()
         {
-            System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(Torvolio.CyCore.Tools.ToolMoveOptionsControl));
+            System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(ToolExtendBuildingOptionsControl));
             this.numDX = new Torvolio.CyGUI.Controls.NumericEditor();
             this.btnOk = new System.Windows.Forms.Button();
             this.numDY = new Torvolio.CyGUI.Controls.NumericEditor();

@@ -122,6 +122,33 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         /// Keeps the enabled states in line with the option buttons and check boxes. It must run
         /// after any change to those controls, and only after the dialog values have been written.
         /// </summary>
+        /// <summary>
+        /// Builds the controls and connects their change events: sizes and options change the
+        /// chimney's shape, the line style only its drawing.
+        /// </summary>
+        private void InitializeDialog()
+        {
+            InitializeComponent();
+            EventHandler visual = new EventHandler(this.OnVisualParamChanged);
+            edtWidth.ValueChanged += visual;
+            edtDepth.ValueChanged += visual;
+            edtRotation.ValueChanged += visual;
+            edtFluesCount.ValueChanged += visual;
+            edtFlueDimension.ValueChanged += visual;
+            edtHeightFixed.ValueChanged += visual;
+            edtHeightAboveRidge.ValueChanged += visual;
+            optHeightAboveRidge.CheckedChanged += visual;
+            chkVentilation.CheckedChanged += visual;
+            chkAllStories.CheckedChanged += visual;
+            chkWithSymbol.CheckedChanged += new EventHandler(this.chkWithSymbol_CheckedChanged);
+            chkWithSymbol.CheckedChanged += visual;
+            aecMaterialSelector1.MaterialChanged += new EventHandler(this.OnMaterialChanged);
+            aecMaterialSelector2.MaterialChanged += new EventHandler(this.OnMaterialChanged);
+            innerTextureTransformSelector.TextureTransformed += new EventHandler(this.OnTextureTransformed);
+            outerTextureTransformSelector.TextureTransformed += new EventHandler(this.OnTextureTransformed);
+            prvLineProperties.PropertiesChanged += delegate(object sender, Torvolio.CyGUI.Drawing.PropertiesPreviewEventArgs e) { OnNonVisualParamChanged(sender, e); };
+        }
+
         void UpdateUI()
         {
             // The two height options are mutually exclusive, so the fixed option is always derived

@@ -217,7 +217,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
     {
       // Changes from the nested tool's properties are pushed into the preview and its toggle
       // offsets rebuilt, then cached 3D cursor geometry is cleared so the new shape is redrawn.
-      cursoringObject.ApplyDataToObject((IList)Properties);
+      cursoringObject.ApplyDataToObject((IList)Properties, null);
       ResetToggleOffsets();
       cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.Twist | Modifications.Scale);
       foreach(IView view in Document.Views)
@@ -242,7 +242,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         // point had.
         currentPoint += ToggleOffset;
         currentPoint.z = foil.WorkingPlane.PlanePoint.z;
-        BaseChimney bChimney = new BaseChimney(document, currentPoint, (IList)cursoringObject.Properties);
+        BaseChimney bChimney = new BaseChimney(document, currentPoint, (IList)cursoringObject.Properties, AECManager.GetStoryFromFoil(document, foil));
         bChimney.AssignWithRoof();
         document.Insert((BaseObject)bChimney, foil, undoText);
       }
@@ -286,7 +286,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
     {
       if(e.DialogResult == DialogResult.OK)
       {
-        cursoringObject.ApplyDataToObject((IList)Properties);
+        cursoringObject.ApplyDataToObject((IList)Properties, null);
         ResetToggleOffsets();
         cursoringObject.AddToggleOffsets(toggleOffsets, Modifications.Twist | Modifications.Scale);
         UpdateCursor();

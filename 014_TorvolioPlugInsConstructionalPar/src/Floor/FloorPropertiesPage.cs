@@ -217,6 +217,21 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 				this._uiLayoutProps.AdjustLayout(this.edtHeight.Value);
 			base.OnDialogPageChanged(sender, e);
 		}
+		/// <summary>
+		/// Builds the controls and connects their change events: the height also adjusts the
+		/// layout, the level is a visual change, the check boxes are non-visual ones.
+		/// </summary>
+		private void InitializePage()
+		{
+			this.InitializeComponent();
+			this.edtHeight.ValueChanged += new EventHandler(this.edtHeight_TextChanged);
+			this.edtLevel.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+			this.aecMaterialSelector.MaterialChanged += new EventHandler(this.OnMaterialChanged);
+			this.textureTransformSelector.TextureTransformed += new EventHandler(this.OnTextureTransformed);
+			this.chkUseMaterialFillProps.CheckedChanged += new EventHandler(this.OnNonVisualParamChanged);
+			this.chkCreateInnerCladding.CheckedChanged += new EventHandler(this.OnNonVisualParamChanged);
+		}
+
 		#region Component Designer generated code
 		private void InitializeComponent()
 		{			

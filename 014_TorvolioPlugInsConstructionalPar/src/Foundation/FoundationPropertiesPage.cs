@@ -52,6 +52,18 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         this.InitializePage();
     }
 
+    /// <summary>
+    /// Builds the controls and connects the editors' changes to the page's change handling.
+    /// </summary>
+    private void InitializePage()
+    {
+      this.InitializeComponent();
+      this.edtThickness.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+      this.edtLevel.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+      this.aecMaterialSelector.MaterialChanged += new EventHandler(this.OnMaterialChanged);
+      this.textureTransformSelector.TextureTransformed += new EventHandler(this.OnTextureTransformed);
+    }
+
     private void InitializeComponent()
     {
       System.ComponentModel.ComponentResourceManager resourceManager = new System.ComponentModel.ComponentResourceManager(typeof (FoundationPropertiesPage));

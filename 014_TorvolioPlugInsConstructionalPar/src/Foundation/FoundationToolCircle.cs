@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
      
       foreach (BaseProperties prop in list)
       {
-        prop.Materials.InstantiateVisuMaterials(true);
+        (prop as AECProperties)?.Materials.InstantiateVisuMaterials(true);
       }
       
       // Lifts the working plane to the storey height, so picked points and preview sit at the top
@@ -137,7 +137,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
             if (center != null)
             {
               double radius = center.GetDistanceTo(pt1);
-              Circle3 circle = new Circle3(vm.ViewManCtoWC(center), radius, vm.Transform.ZAxis);
+              Circle3 circle = new Circle3(vm.ViewManCtoWC(new Vector3(center)), radius, vm.Transform.ZAxis);
               Poly2 poly = new Poly2(circle.Discretize(), AxisType.XY);
               poly.Closed = true;
               BaseFoundation foundation = new BaseFoundation(document, foil, poly, list);

@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       // thickness 0.3 give 2.7.
       if (storyFromFoil != null && data != null)
         this.workingPlaneOffset = storyFromFoil.Height - data.Thickness;
-      this.cursor = new BaseCursor((Tool) this, true);
+      this.cursor = new Torvolio.CyCore.Cursors.CursorPolygon((Tool) this, true);
     }
 
     public override BasePropertiesCollList Properties

@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       BStory storyFromFoil = AECManager.GetStoryFromFoil(this.document, this.foil);
       if (storyFromFoil != null && data != null)
         this.workingPlaneOffset = storyFromFoil.Height;
-      this.cursor = new RectangleToolCursor(this, true);
+      this.cursor = new Torvolio.CyCore.Cursors.CursorRectangle(this, true);
     }
 
     public override BasePropertiesCollList Properties

@@ -148,5 +148,94 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
 			// Builds the controls that a pre-initializing constructor skipped.
 			InitializeAlignment();
 		}
+
+
+
+		/// <summary>
+		/// Creates the page's controls in a plain layout: each label with its control on one row,
+		/// top to bottom, and connects their events.
+		/// </summary>
+		private void InitializeComponent()
+		{
+			this.components = new System.ComponentModel.Container();
+			this.grpProperties = new System.Windows.Forms.GroupBox();
+			this.lblMaterial = new System.Windows.Forms.Label();
+			this.acmsMaterial = new AECMaterialDynamicSelector();
+			this.textureSelector = new TextureTransformSelector();
+			this.chkIgnoreOpenings = new System.Windows.Forms.CheckBox();
+			this.lblHeight = new System.Windows.Forms.Label();
+			this.chkContinuous = new System.Windows.Forms.CheckBox();
+			this.lblWidth = new System.Windows.Forms.Label();
+			this.nBorder = new NumericEditor();
+			this.nWidth = new NumericEditor();
+			this.nHeight = new NumericEditor();
+			this.lblBorder = new System.Windows.Forms.Label();
+			this.cbWidths = new System.Windows.Forms.ComboBox();
+			this.SuspendLayout();
+			int top = 8;
+			this.lblMaterial.Text = ResourceHelper.GetString("GridColumnElementPropertiesPage.lblMaterial");
+			this.lblMaterial.Name = "lblMaterial";
+			this.lblMaterial.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblMaterial);
+			this.acmsMaterial.Name = "acmsMaterial";
+			this.acmsMaterial.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.acmsMaterial);
+			top += 26;
+			this.textureSelector.Name = "textureSelector";
+			this.textureSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.textureSelector);
+			top += 26;
+			this.chkIgnoreOpenings.Text = ResourceHelper.GetString("GridColumnElementPropertiesPage.chkIgnoreOpenings");
+			this.chkIgnoreOpenings.Name = "chkIgnoreOpenings";
+			this.chkIgnoreOpenings.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.chkIgnoreOpenings);
+			top += 26;
+			this.chkContinuous.Text = ResourceHelper.GetString("GridColumnElementPropertiesPage.chkContinuous");
+			this.chkContinuous.Name = "chkContinuous";
+			this.chkContinuous.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.chkContinuous);
+			top += 26;
+			this.lblBorder.Text = ResourceHelper.GetString("GridColumnElementPropertiesPage.lblBorder");
+			this.lblBorder.Name = "lblBorder";
+			this.lblBorder.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblBorder);
+			this.nBorder.Name = "nBorder";
+			this.nBorder.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.nBorder);
+			top += 26;
+			this.lblWidth.Text = ResourceHelper.GetString("GridColumnElementPropertiesPage.lblWidth");
+			this.lblWidth.Name = "lblWidth";
+			this.lblWidth.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblWidth);
+			this.nWidth.Name = "nWidth";
+			this.nWidth.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.nWidth);
+			top += 26;
+			this.lblHeight.Text = ResourceHelper.GetString("GridColumnElementPropertiesPage.lblHeight");
+			this.lblHeight.Name = "lblHeight";
+			this.lblHeight.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblHeight);
+			this.nHeight.Name = "nHeight";
+			this.nHeight.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.nHeight);
+			top += 26;
+			this.cbWidths.Name = "cbWidths";
+			this.cbWidths.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.cbWidths);
+			top += 26;
+			this.nWidth.ValueChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.nHeight.ValueChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.nBorder.ValueChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.chkContinuous.CheckedChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.chkIgnoreOpenings.CheckedChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.acmsMaterial.MaterialChanged += new System.EventHandler(this.acmsMaterial_MaterialChanged);
+			this.acmsMaterial.MaterialChanged += new System.EventHandler(this.OnMaterialChanged);
+			this.textureSelector.TextureTransformed += new System.EventHandler(this.OnTextureTransformed);
+			this.Name = "GridColumnElementPropertiesPage";
+			this.Text = ResourceHelper.GetString("GridColumnElementPropertiesPage.Text");
+			this.Size = new System.Drawing.Size(352, top + 8);
+			this.ResumeLayout(false);
+		}
+
 	}
 }

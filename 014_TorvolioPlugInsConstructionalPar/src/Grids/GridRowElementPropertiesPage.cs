@@ -179,5 +179,94 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
 			// Builds the controls that a pre-initializing constructor skipped.
 			InitializeAlignment();
 		}
+
+
+
+		/// <summary>
+		/// Creates the page's controls in a plain layout: each label with its control on one row,
+		/// top to bottom, and connects their events.
+		/// </summary>
+		private void InitializeComponent()
+		{
+			this.components = new System.ComponentModel.Container();
+			this.grpProperties = new System.Windows.Forms.GroupBox();
+			this.lblMaterial = new System.Windows.Forms.Label();
+			this.acmsMaterial = new AECMaterialDynamicSelector();
+			this.textureSelector = new TextureTransformSelector();
+			this.lblHeight = new System.Windows.Forms.Label();
+			this.lblWidth = new System.Windows.Forms.Label();
+			this.numHeight = new NumericEditor();
+			this.numBorder = new NumericEditor();
+			this.numWidth = new NumericEditor();
+			this.lblBorder = new System.Windows.Forms.Label();
+			this.cbHeights = new System.Windows.Forms.ComboBox();
+			this.chkContinuous = new System.Windows.Forms.CheckBox();
+			this.chkIgnoreOpenings = new System.Windows.Forms.CheckBox();
+			this.SuspendLayout();
+			int top = 8;
+			this.lblMaterial.Text = ResourceHelper.GetString("GridRowElementPropertiesPage.lblMaterial");
+			this.lblMaterial.Name = "lblMaterial";
+			this.lblMaterial.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblMaterial);
+			this.acmsMaterial.Name = "acmsMaterial";
+			this.acmsMaterial.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.acmsMaterial);
+			top += 26;
+			this.textureSelector.Name = "textureSelector";
+			this.textureSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.textureSelector);
+			top += 26;
+			this.lblHeight.Text = ResourceHelper.GetString("GridRowElementPropertiesPage.lblHeight");
+			this.lblHeight.Name = "lblHeight";
+			this.lblHeight.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblHeight);
+			this.numHeight.Name = "numHeight";
+			this.numHeight.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.numHeight);
+			top += 26;
+			this.lblBorder.Text = ResourceHelper.GetString("GridRowElementPropertiesPage.lblBorder");
+			this.lblBorder.Name = "lblBorder";
+			this.lblBorder.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblBorder);
+			this.numBorder.Name = "numBorder";
+			this.numBorder.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.numBorder);
+			top += 26;
+			this.lblWidth.Text = ResourceHelper.GetString("GridRowElementPropertiesPage.lblWidth");
+			this.lblWidth.Name = "lblWidth";
+			this.lblWidth.SetBounds(8, top + 3, 150, 21);
+			this.Controls.Add(this.lblWidth);
+			this.numWidth.Name = "numWidth";
+			this.numWidth.SetBounds(160, top, 180, 21);
+			this.Controls.Add(this.numWidth);
+			top += 26;
+			this.cbHeights.Name = "cbHeights";
+			this.cbHeights.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.cbHeights);
+			top += 26;
+			this.chkContinuous.Text = ResourceHelper.GetString("GridRowElementPropertiesPage.chkContinuous");
+			this.chkContinuous.Name = "chkContinuous";
+			this.chkContinuous.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.chkContinuous);
+			top += 26;
+			this.chkIgnoreOpenings.Text = ResourceHelper.GetString("GridRowElementPropertiesPage.chkIgnoreOpenings");
+			this.chkIgnoreOpenings.Name = "chkIgnoreOpenings";
+			this.chkIgnoreOpenings.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.chkIgnoreOpenings);
+			top += 26;
+			this.numWidth.ValueChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.numHeight.ValueChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.numBorder.ValueChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.chkContinuous.CheckedChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.chkIgnoreOpenings.CheckedChanged += new System.EventHandler(this.OnVisualParamChanged);
+			this.acmsMaterial.MaterialChanged += new System.EventHandler(this.acmsMaterial_MaterialChanged);
+			this.acmsMaterial.MaterialChanged += new System.EventHandler(this.OnMaterialChanged);
+			this.textureSelector.TextureTransformed += new System.EventHandler(this.OnTextureTransformed);
+			this.Name = "GridRowElementPropertiesPage";
+			this.Text = ResourceHelper.GetString("GridRowElementPropertiesPage.Text");
+			this.Size = new System.Drawing.Size(352, top + 8);
+			this.ResumeLayout(false);
+		}
+
 	}
 }

@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
                 updateDialogDataResult = UpdateDialogDataResult.DataValidated;
                 // Control values are written with FillData(false); on finishing the page,
                 // FillData(true) is used instead.
-                layoutControl.FillData(false);
+                layoutControl.UpdateDialogData(false);
                 // Layout changes are applied right after the control data is written to the
                 // properties.
                 layoutPropertiesObject.UpdateLayoutChanges();
@@ -96,6 +96,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
             }
         }
         #endregion
+
+        /// <summary>
+        /// Builds the control; a change of the layout in it is a change of the page.
+        /// </summary>
+        private void InitializePage()
+        {
+            InitializeComponent();
+            layoutControl.LayoutChanged += new EventHandler(OnDialogPageChanged);
+        }
 
         #region Generated Methods
         private void InitializeComponent()
@@ -129,7 +138,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 
         private void LayoutPropertiesPage_FinishingDialogPage(object sender, CyFinishDialogEventArgs e)
         {
-            layoutControl.FillData(true);
+            layoutControl.UpdateDialogData(true);
         }
     }
 }

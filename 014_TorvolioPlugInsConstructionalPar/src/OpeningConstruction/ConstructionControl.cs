@@ -397,6 +397,38 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
         }
 
         /// <summary>
+        ///     Occurs when another casement is chosen: its name, type, profile and offsets are
+        ///     shown, with the flag set so the editors' change events are not written back.
+        /// </summary>
+        private void cboCasementSelectedIndexChanged(object sender, EventArgs e)
+        {
+            if (updating)
+            {
+                return;
+            }
+            updating = true;
+            try
+            {
+                Casement casement = currentCasement;
+                if (casement != null)
+                {
+                    txtCasementName.Text = casement.Name;
+                    lblCasementTypeValue.Text = casement.GetTypeName();
+                    cboCasementProfile.SelectedIndex = openingConstruction.Construction.Profiles.IndexOfReference(casement.Profile);
+                    numCasementOverlap.Value = casement.Overlap;
+                    numCasementDepthOffset.Value = casement.DepthOffset;
+                    typeEditor.Casement = casement;
+                    fillingEditor.Casement = casement;
+                }
+            }
+            finally
+            {
+                updating = false;
+            }
+            UpdateSketch(false);
+        }
+
+        /// <summary>
         ///     Occurs when the casement combobox gets the focus.
         /// </summary>
         /// <param name="sender">

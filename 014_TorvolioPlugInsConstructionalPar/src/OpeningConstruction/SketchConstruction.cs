@@ -184,8 +184,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 							// so clicks on them select the matching item; otherwise they are
 							// display only.
 							if(controlList != null)   {
-								var elementProp = controlList.FindElementProperties(element);								
-								AddPrimitive(outlineElement, controlList.grpFrame, elementProp);
+								var elementProp = controlList.GetElementIndex(element);								
+								AddPrimitive(outlineElement, controlList.cboElement, elementProp);
 							} else  {
 								AddPrimitive( outlineElement);
 							}
@@ -220,8 +220,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 						outlineElement.Filling.FillColor = this.colorCasement;
 						outlineElement.LineProps.LineColor = this.colorOutline;
 						if(controlList != null)   {
-							var elementProp = controlList.FindElementProperties(element);
-							AddPrimitive(outlineElement, controlList.grpFrame, elementProp);
+							var elementProp = controlList.GetElementIndex(element);
+							AddPrimitive(outlineElement, controlList.cboElement, elementProp);
 						} else  {
 							AddPrimitive(outlineElement);
 						}
@@ -240,7 +240,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 						casPoly.Filling.BackColor = this.colorFilling;
 						casPoly.LineProps.LineColor = this.colorOutline;
 						if(controlList != null)
-							AddPrimitive(casPoly, controlList.grpFilling, i);
+							AddPrimitive(casPoly, controlList.cboCasement, i);
 						else 
 							AddPrimitive(casPoly);
 
@@ -282,7 +282,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 					if(param != null)   {
 						SketchMeasureLength paramPrim = new SketchMeasureLength(this, param.CreateBaseLine(), param.Distance);
 						if(controlList != null)
-							AddPrimitive(paramPrim, controlList.grpParams, i);
+							AddPrimitive(paramPrim, controlList.cboParameter, i);
 						else 
 							AddPrimitive(paramPrim);
 					}
@@ -304,7 +304,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				constructionProps.Construction.ComputeGeometry();
 			}
 			// add bounding box of the frame  etc
-			BBox2 bounds = constructionProps.Construction.Frame.Shape.GetBBox();
+			BBox2 bounds = constructionProps.Construction.Frame.Shape.Contour.GetBBox();
 			// add bounding box of the parameter lines
 			foreach(Parameter param in constructionProps.Construction.Parameters)
 				bounds.AddBounds(param.GetBBox());

@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 								construction.Width = props.Width;
 								construction.Height = props.Height;
 							}
-							props.InvokeEvent(DialogDataEventType.UpdateDialog);
+							props.InvokeEvent(DialogDataEventType.UpdateDialog, this, EventArgs.Empty);
 						}
 					}
 				}

@@ -296,7 +296,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     // The stored fitting offset is relative to the casement centre, but the editor
                     // shows it relative to the casement origin. Example: centre y 0.6 and editor
                     // value 1.05 store 0.45; the read-back branch adds the centre again.
-                    fitting.Offset.y = numFittingOffset.Value - casement.Shape.GetCenter().y;
+                    fitting.Offset.y = numFittingOffset.Value - casement.Shape.Contour.GetCenter().y;
                     casement.Hinge = optFittingPos.CheckedIndex == 1 ? HingePlacement.Left : HingePlacement.Right;
                 }
                 elementsProps.ScaleShutterObject = !chkScaleObject.Checked;
@@ -343,7 +343,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 chkFoldRotary.Checked = elementsProps.FoldProps.IsRotating;
                 if (fitting != null) {
                     fileSelFittings.File = fitting.FitmentFile;
-                    numFittingOffset.Value = fitting.Offset.y + casement.Shape.GetCenter().y;
+                    numFittingOffset.Value = fitting.Offset.y + casement.Shape.Contour.GetCenter().y;
                 }
                 chkScaleObject.Checked = !elementsProps.ScaleShutterObject;
                 fileSelShutters.File = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
@@ -399,7 +399,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     }
                 }
                 if (Math.Abs(heightOffset) > 1e-05 || Math.Abs(supportOffset) > 1e-05) {
-                    ShutterSupportPropertiesChanged?.Invoke(this, new ShutterSupportChangedEventArgs(supportOffset, heightOffset));
+                    ShutterSupportPropertiesChanged?.Invoke(this, new BaseOpeningPropertyChangedEventArgs(heightOffset, supportOffset));
                 }
             }
         }
@@ -560,7 +560,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             if (casement != null) {
                 OpeningHandle handle = casement.Fittings.OfType<OpeningHandle>().FirstOrDefault();
                 if (handle != null) {
-                    handle.Offset.y = numFittingOffset.Value - casement.Shape.GetCenter().y;
+                    handle.Offset.y = numFittingOffset.Value - casement.Shape.Contour.GetCenter().y;
                 }
             }
             UpdatePreview();
@@ -585,7 +585,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             casement.Fittings.Clear();
             if (chkUseFittings.Checked) {
                 fitting = new OpeningHandle(casement);
-                numFittingOffset.Value = fitting.Offset.y + casement.Shape.GetCenter().y;
+                numFittingOffset.Value = fitting.Offset.y + casement.Shape.Contour.GetCenter().y;
                 // Keeps the file already chosen in the selector. When none is chosen, the handle's
                 // own default file is shown and loaded into the fitting preview.
                 fitting.FitmentFile = fileSelFittings.File ?? fitting.FitmentFile;
@@ -616,7 +616,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // extension. Otherwise the change is ignored.
                 ProfileLoader loader = category.IORegister.FindLoaderByExtension(e.FileName) as ProfileLoader;
                 if (loader != null) {
-                    elementsProps.FoldProps.Profile.CopyValuesFrom(loader.Load(e.FileName) as IGeo2D);
+                    elementsProps.FoldProps.Profile.CopyValuesFrom(loader.Load(e.FileName) as Profile2);
                     numOriginX.Value = profile.origin.x;
                     numOriginY.Value = profile.origin.y;
                     BBox2 bounds = profile.GetBBox();

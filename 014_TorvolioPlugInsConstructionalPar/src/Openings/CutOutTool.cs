@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // Runs after cursoringObject is assigned, so the offsets are computed with the
             // template in place.
             base.UpdateToggleOffsets();
-            CutOutCursor cutOutCursor = new CutOutCursor(this);
+            CursorStandard cutOutCursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
             // The 3D cursor group holds the opening solid first and the arrow, if any, last.
             cutOutCursor.Cursor3D = SceneManager.CreateGroupNode();
             cutOutCursor.Cursor3D.AddChild(baseCutOut.OpeningSolid.VisualizationObject(null));
@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
         protected override void UpdateCursor()
         {
-            CutOutCursor cutOutCursor = this.cursor as CutOutCursor;
+            CursorStandard cutOutCursor = this.cursor as CursorStandard;
             if (cutOutCursor != null)
             {
                 // With no wall or an invalid position, the lines are cleared and the cursor is

@@ -131,8 +131,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // before it is measured.
             poly.Rotate(Vector2.zeroVector, -baseDoor.RefNormalRotationZ);
             poly.Translate(new Vector2(point));
-            Line2[] measuring = ((IShowMeasureLinesProvider)anElement).GetMeasuring(viewMap2D.ViewMan2D, new Poly3(poly), true);
-            for (int i = 0; i < measuring.Length; i++)
+            Torvolio.CyMath.Collections.Line2List measuring = ((IShowMeasureLinesProvider)anElement).GetMeasuring(viewMap2D.ViewMan2D, new Poly3(poly), true);
+            for (int i = 0; i < measuring.Count; i++)
             {
                 Line2 aLine = measuring[i];
                 // Lines shorter than 1E-05 are skipped.

@@ -35,7 +35,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // Ceilings are made visible, since holes can only be placed into a visible ceiling.
             Tool.EnsureVisibiliy(Application.ActiveView, typeof(BaseCeiling));
 
-            BaseHole hole = new BaseHole(doc, null, null, null, Vector3.unitZ, propsList, HoleType.Wall, true);
+            BaseHole hole = new BaseHole(doc, null, (BaseOpeningElementContour)null, null, Vector3.unitZ, propsList, HoleType.Wall, true);
             
             cursoringObject = hole;
             HoleCursor holeCursor = new HoleCursor(this);

@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // centre at the insertion point; with radius 0.5 the origin is (-0.5, -0.5).
             oc.Origin.x = -radius;
             oc.Origin.y = -radius;
-            oc.AddCircle (radius);
+            oc.AddEllipse (radius, radius);
 
 				switch (holeType)
 				{

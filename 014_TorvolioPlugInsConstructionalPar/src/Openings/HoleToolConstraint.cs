@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				if (viewMap is ViewMap3D)
 				{
-					Plane wallPlane = new Plane(wall.CenterLine, wall.Height);
+					Plane wallPlane = new Plane(wall.CenterLine.p1, wall.CenterLine.p2, wall.CenterLine.p1 + new Vector3(0.0, 0.0, wall.Height));
 					Ray viewRay = (viewMap as ViewMap3D).GetViewRay(tool.CurrentPixPoint);
 					IntersectionResult interRes = wallPlane.Intersection(viewRay);
 					if (interRes.IsIntersecting)

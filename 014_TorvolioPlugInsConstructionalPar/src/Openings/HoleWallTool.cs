@@ -47,7 +47,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				pcl.Add(new BaseHoleProperties(HoleType.Wall));
 			}
 			// The cursor hole has no parent yet; it is cloned for each insertion.
-			this.cursoringObject = new CaltaRa.Elements.BaseHole(doc, null, null, null, Vector3.zeroVector, pcl, HoleType.Wall, true);
+			this.cursoringObject = new CaltaRa.Elements.BaseHole(doc, null, (CaltaRa.Elements.BaseOpeningElementContour)null, null, Vector3.zeroVector, pcl, HoleType.Wall, true);
 			UpdateToggleOffsets();
 			HoleCursor windowCursor = new HoleCursor(this);
 			windowCursor.Cursor3D = SceneManager.CreateGroupNode();

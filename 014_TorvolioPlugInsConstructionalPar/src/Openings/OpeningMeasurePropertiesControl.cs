@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// from writing half-filled control state back into openingProps.
 			this.initializing = true;
 
-			var unit1 = Torvolio.CyCore.Application.Settings.Unit.Units[(int)CyUnitType.UnitTypeLength];
+			var unit1 = Torvolio.CyCore.Application.Settings.Unit.Units[1];
 			this.openingProps = openingProps;
 			if (unit1 != null)
 			{

@@ -319,7 +319,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // arc opens away from the wall on either sill.
                 var msrangle = new SketchMeasureAngle(this.sketchSill, refPoint, -sill.Angle);
                 msrangle.Offset = outside ? new Vector2(5.0, -5.0) : new Vector2(-5.0, -5.0);
-				msrangle.Alignment = AngleAlignment.DOWN;
+				msrangle.Alignment = AngleAlignment.VerticalDown;
 				msrangle.Direction = (outside ? MoveDirection.Left : MoveDirection.Right);
 				this.sketchSill.AddPrimitive(msrangle, this.edtAngle);
 			}
@@ -335,7 +335,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// Switching sills only changes currentSill and reloads the controls from data; edits
 			// already made were written back through the change events.
 			this.currentSill = ((this.cboSelectSill.SelectedIndex == 0) ? sillProperties.Outside : sillProperties.Inside);
-			((CyDialogPage)this).UpdateDialogData(false);
+			this.UpdateDialogData(false);
 		}
 
 		private void InitializeComponent()

@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // point so the lines follow the cursor, not the window's stored position.
             dimPoly.Rotate(Vector2.zeroVector, -window.RefNormalRotationZ);
             dimPoly.Translate(new Vector2(point));
-            Line2[] measLines = showMeasProv.GetMeasuring(viewMap2D.ViewMan2D, new Poly3(dimPoly), true);
+            Torvolio.CyMath.Collections.Line2List measLines = showMeasProv.GetMeasuring(viewMap2D.ViewMan2D, new Poly3(dimPoly), true);
             foreach (Line2 line in measLines)
             {
                 // Lines shorter than 0.00001 are skipped because they have no direction to offset

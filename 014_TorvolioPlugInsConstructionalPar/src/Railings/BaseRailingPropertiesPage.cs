@@ -412,11 +412,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     this.railingCatalogSelector.Category = CatalogCategoryType.Objects;
                     this.railingCatalogSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Railings];
                     this.objectFileSelector.Category = CatalogCategoryType.Objects;
-                    this.objectFileSelector.File = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetAbsolutePath(this.props.ObjFile);
+                    this.objectFileSelector.File = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetAbsolutePath(this.props.ObjFile);
                     this.finalFileSelector.Category = CatalogCategoryType.Objects;
                     this.finalFileSelector.File = Path.Combine(GlobalConfig.CatalogPath, this.props.FinalFile);
                     this.customFillingSelector.Category = CatalogCategoryType.Objects;
-                    IORegister triangularGridIO = IOManager.IORegistry[CyFileType.TriangularGrid];
+                    IORegister triangularGridIO = IOManager.IORegistry[CyFileType.Mesh];
                     this.customFillingSelector.File = triangularGridIO.DefaultPaths.GetAbsolutePath(@"*Aussen\Haus\Balkon\Fuellung\fuellung1.cyg");
                 }
                 finally
@@ -442,13 +442,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
                 switch (this.curSeg.Filling.FillingType)
                 {
-                    case FillingType.Tube:
+                    case FillingType.Vertical:
                         this.m_FillingTabCtrl.SelectTab(this.m_TubeTab);
                         break;
-                    case FillingType.Bar:
+                    case FillingType.Horizontal:
                         this.m_FillingTabCtrl.SelectTab(this.m_BarTab);
                         break;
-                    case FillingType.Panel:
+                    case FillingType.Solid:
                         this.m_FillingTabCtrl.SelectTab(this.m_PanelTab);
                         break;
                 }
@@ -513,22 +513,22 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.poleBaseSizeZ.Value = this.curSeg.Pole.BaseSize.z;
                 this.poleBaseSizeY.Value = this.curSeg.Pole.BaseSize.y;
                 this.poleBaseSizeX.Value = this.curSeg.Pole.BaseSize.x;
-                this.poleBasicCircle.Checked = this.curSeg.Pole.BaseType == ProfileType.Circular;
-                this.poleBasicRect.Checked = this.curSeg.Pole.BaseType == ProfileType.Rectangular;
+                this.poleBasicCircle.Checked = this.curSeg.Pole.BaseType == ProfileType.Circle;
+                this.poleBasicRect.Checked = this.curSeg.Pole.BaseType == ProfileType.Rect;
                 this.swapPoleBaseDir.Checked = this.curSeg.Pole.SwapBaseDir;
-                this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Tube;
-                this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Bar;
-                this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.FrameFill;
-                this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Panel;
+                this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Vertical;
+                this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Horizontal;
+                this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.Grid;
+                this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Solid;
                 this.solidFillingHasFastener.Checked = this.curSeg.Filling.SolidFilling.FastenerLayout != FastenerType.None;
                 this.railingHeight.Value = this.props.Height;
                 this.segmentLength.Value = this.props.SegmentLength;
                 this.railingDistance.Value = this.props.Distance;
                 this.distanceToLevel.Value = this.props.DistanceToLevel;
                 this.useHandrail.Checked = this.props.WithHandrail;
-                this.boundingPoles.Checked = this.props.PoleOptions.HasFlag(PoleSettings.Bounding);
-                this.poleRightSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.Right);
-                this.poleLeftSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.Left);
+                this.boundingPoles.Checked = this.props.PoleOptions.HasFlag(PoleSettings.WithPoles);
+                this.poleRightSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.AtEnd);
+                this.poleLeftSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.AtBeginning);
                 this.solidFillingOffsetX.Value = (this.curSeg.Filling.SolidFilling.Offset.x);
                 this.solidFillingOffsetY.Value = (this.curSeg.Filling.SolidFilling.Offset.y);
                 this.solidFillingOffsetZ.Value = (this.curSeg.Filling.SolidFilling.Offset.z);
@@ -539,10 +539,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // example, a filling 1.20 wide with offset 0.05 shows 1.15.
                 this.solidFillingWidth.Value = (this.curSeg.Filling.Size.x - this.curSeg.Filling.SolidFilling.Offset.x);
                 this.solidFillingHeight.Value = (this.curSeg.Filling.Size.z - this.curSeg.Filling.SolidFilling.Offset.y);
-                this.solidFrameInside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Inside;
-                this.solidFrameNone.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.NoFrame;
-                this.solidFrameOutside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside;
-                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Panel;
+                this.solidFrameInside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Default;
+                this.solidFrameNone.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Simple;
+                this.solidFrameOutside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame;
+                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Rectangle;
                 this.verticalBarDistance.Value = vProfile.AverageDistance;
                 this.verticalBarOffsetZ.Value = vProfile.Offset.z;
                 this.verticalBarWithOffsetTop.Checked = vProfile.WithOffsetTop;
@@ -550,9 +550,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.verticalBarOffsetX.Value = vProfile.Offset.x;
                 this.verticalBarOffsetY.Value = vProfile.Offset.y;
                 this.verticalBarDistance.Value = vProfile.Distance;
-                this.verticalFrameInside.Checked = vProfile.FrameLayout == FrameType.Inside;
-                this.verticalFrameNone.Checked = vProfile.FrameLayout == FrameType.NoFrame;
-                this.verticalFrameOutside.Checked = vProfile.FrameLayout == FrameType.Outside;
+                this.verticalFrameInside.Checked = vProfile.FrameLayout == FrameType.Default;
+                this.verticalFrameNone.Checked = vProfile.FrameLayout == FrameType.Simple;
+                this.verticalFrameOutside.Checked = vProfile.FrameLayout == FrameType.Frame;
                 this.verticalBarWithOffsetX.Checked = vProfile.WithOffsetX;
                 this.verticalBarWithOffsetY.Checked = vProfile.WithOffsetY;
                 this.verticalBarAverage.Checked = vProfile.Average;
@@ -572,9 +572,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.horizontalBarFastenerHeight.Value = hProfile.FastenerHeight;
                 this.barOverhangEnd.Value = hProfile.BarOverhang[1];
                 this.barOverhangStart.Value = hProfile.BarOverhang[0];
-                this.horizontalFrameInside.Checked = hProfile.FrameLayout == FrameType.Inside;
-                this.horizontalFrameNone.Checked = hProfile.FrameLayout == FrameType.NoFrame;
-                this.horizontalFrameOutside.Checked = hProfile.FrameLayout == FrameType.Outside;
+                this.horizontalFrameInside.Checked = hProfile.FrameLayout == FrameType.Default;
+                this.horizontalFrameNone.Checked = hProfile.FrameLayout == FrameType.Simple;
+                this.horizontalFrameOutside.Checked = hProfile.FrameLayout == FrameType.Frame;
                 this.horizontalBarWithOffsetX.Checked = hProfile.WithOffsetX;
 
                 this.handrailOffsetZ.Value = curSeg.Handrail.OffsetZ;
@@ -584,13 +584,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // With frame filling, the vertical bar offset and fastener controls are turned
                 // off. Some of them are turned back on by the state logic after this if/else,
                 // which runs in both directions.
-                this.verticalBarWithOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
-                this.verticalBarWithOffsetTop.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
-                this.verticalBarWithOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
-                this.verticalBarOffsetZ.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
-                this.verticalBarOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
-                this.verticalBarOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
-                this.verticalBarWithFastener.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
+                this.verticalBarWithOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
+                this.verticalBarWithOffsetTop.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
+                this.verticalBarWithOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
+                this.verticalBarOffsetZ.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
+                this.verticalBarOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
+                this.verticalBarOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
+                this.verticalBarWithFastener.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
                 dialogDataUpdated = UpdateDialogDataResult.DialogUpdated;
             }
             else
@@ -625,11 +625,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // Pole options are built as flags: start from Bounding or Normal, then add Right
                 // and Left. The adds assume Right and Left are separate bits that are not already
                 // set in the starting value.
-                this.props.PoleOptions = this.boundingPoles.Checked ? PoleSettings.Bounding : PoleSettings.Normal;
+                this.props.PoleOptions = this.boundingPoles.Checked ? PoleSettings.WithPoles : (PoleSettings)0;
                 if (this.poleRightSide.Checked)
-                    this.props.PoleOptions += (int)PoleSettings.Right;
+                    this.props.PoleOptions += (int)PoleSettings.AtEnd;
                 if (this.poleLeftSide.Checked)
-                    this.props.PoleOptions += (int)PoleSettings.Left;
+                    this.props.PoleOptions += (int)PoleSettings.AtBeginning;
                 // Using only average segment length
                 this.props.AverageSegmentLength = this.useAverageSegment.Checked;
                 this.props.UseNextLargestSegSize = this.useNextLargestSegSize.Checked;
@@ -644,19 +644,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // Type of panel
                 if (this.fillingTypeTubeFill.Checked)
                 {
-                    this.curSeg.Filling.FillingType = FillingType.Tube;
+                    this.curSeg.Filling.FillingType = FillingType.Vertical;
                 }
                 else if (this.fillingTypeBarFill.Checked)
                 {
-                    this.curSeg.Filling.FillingType = FillingType.Bar;
+                    this.curSeg.Filling.FillingType = FillingType.Horizontal;
                 }
                 else if (this.fillingTypeFrameFill.Checked)
                 {
-                    this.curSeg.Filling.FillingType = FillingType.FrameFill;
+                    this.curSeg.Filling.FillingType = FillingType.Grid;
                 }
                 else
                 {
-                    this.curSeg.Filling.FillingType = FillingType.Panel;
+                    this.curSeg.Filling.FillingType = FillingType.Solid;
                 }
 
                 // The fastener layout depends on both the checkbox and the current frame layout.
@@ -664,9 +664,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // with an inside frame. Every other case gives None. Because FrameLayout is
                 // assigned a few lines later, this uses the layout from before this update.
                 this.curSeg.Filling.SolidFilling.FastenerLayout = this.solidFillingHasFastener.Checked
-                    ? (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside ? FastenerType.Standard : FastenerType.None)
-                    : (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Inside
-                      ? FastenerType.Standard
+                    ? (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame ? FastenerType.Vertical : FastenerType.None)
+                    : (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Default
+                      ? FastenerType.Vertical
                       : FastenerType.None);
 
                 this.curSeg.Filling.SolidFilling.Offset.x = solidFillingOffsetX.Value;
@@ -675,19 +675,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.curSeg.Filling.SolidFilling.FrameOffset.y = frameSolidOffsetY.Value;
                 this.curSeg.Filling.SolidFilling.FrameOffset.z = frameSolidOffsetZ.Value;
                 this.curSeg.Filling.SolidFilling.FrameLayout = solidFrameInside.Checked
-                    ? FrameType.Inside
-                    : (solidFrameNone.Checked ? FrameType.NoFrame : FrameType.Outside);
+                    ? FrameType.Default
+                    : (solidFrameNone.Checked ? FrameType.Simple : FrameType.Frame);
                 // A panel type that is not selected here keeps whatever type the segment already
                 // had. The radio button is then set again from the stored type.
-                this.curSeg.Filling.SolidFilling.FillingType = this.solidPanelRadio.Checked ? SolidFillingType.Panel : this.curSeg.Filling.SolidFilling.FillingType;
-                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Panel;
+                this.curSeg.Filling.SolidFilling.FillingType = this.solidPanelRadio.Checked ? SolidFillingType.Rectangle : this.curSeg.Filling.SolidFilling.FillingType;
+                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Rectangle;
                 this.curSeg.Filling.SolidFilling.Size.y = this.solidFillingSizeY.Value;
 
                 // Horizontal bar
                 hProfile.WithFastener = this.horizontalBarWithFastener.Checked;
                 hProfile.FrameLayout = this.horizontalFrameNone.Checked
-                    ? FrameType.NoFrame
-                    : (this.horizontalFrameInside.Checked ? FrameType.Inside : FrameType.Outside);
+                    ? FrameType.Simple
+                    : (this.horizontalFrameInside.Checked ? FrameType.Default : FrameType.Frame);
                 hProfile.Average = this.horizontalBarAverage.Checked;
                 hProfile.WithOffsetX = this.horizontalBarWithOffsetX.Checked;
                 hProfile.Offset.x = this.horizontalBarOffsetX.Value;
@@ -702,8 +702,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // Vertical bar
                 vProfile.WithFastener = this.verticalBarWithFastener.Checked;
                 vProfile.FrameLayout = this.verticalFrameInside.Checked
-                    ? FrameType.Inside
-                    : (this.verticalFrameOutside.Checked ? FrameType.Outside : FrameType.NoFrame);
+                    ? FrameType.Default
+                    : (this.verticalFrameOutside.Checked ? FrameType.Frame : FrameType.Simple);
                 vProfile.Average = this.verticalBarAverage.Checked;
                 vProfile.WithOffsetX = this.verticalBarWithOffsetX.Checked;
                 vProfile.WithOffsetY = this.verticalBarWithOffsetY.Checked;
@@ -734,7 +734,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     if (Math.Abs(before - this.curSeg.Handrail.Height) > 0.00001)
                     {
                         this.curSeg.Pole.Size.z += before - this.curSeg.Handrail.Height;
-                        this.curSeg.Filling.Size += before - this.curSeg.Handrail.Height;
+                        this.curSeg.Filling.Size.z += before - this.curSeg.Handrail.Height;
                         this.curSeg.Handrail.Position.z = this.curSeg.Pole.Size.z;
                     }
                 }
@@ -745,8 +745,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.curSeg.Pole.BaseSize.y = this.poleBaseSizeY.Value;
                 this.curSeg.Pole.BaseSize.x = this.poleBaseSizeX.Value;
                 this.curSeg.Pole.BaseType = this.poleBasicCircle.Checked
-                    ? ProfileType.Circular
-                    : (this.poleBasicRect.Checked ? ProfileType.Rectangular : ProfileType.Polygon);
+                    ? ProfileType.Circle
+                    : (this.poleBasicRect.Checked ? ProfileType.Rect : ProfileType.Profile2);
                 this.curSeg.Pole.SwapBaseDir = this.swapPoleBaseDir.Checked;
                 dialogDataUpdated = UpdateDialogDataResult.DialogUpdated;
             }
@@ -767,8 +767,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             // because the geometry comes from that object.
             this.m_FillingTab.Enabled = !this.useSegmentObject3D.Checked;
             this.m_SegmentsTab.Enabled = !this.useSegmentObject3D.Checked;
-            this.verticalBarOffsetX.Enabled = this.verticalBarWithOffsetX.Checked && vProfile.FrameLayout == FrameType.Outside;
-            this.verticalBarWithOffsetX.Enabled = vProfile.FrameLayout == FrameType.Outside;
+            this.verticalBarOffsetX.Enabled = this.verticalBarWithOffsetX.Checked && vProfile.FrameLayout == FrameType.Frame;
+            this.verticalBarWithOffsetX.Enabled = vProfile.FrameLayout == FrameType.Frame;
             this.verticalBarOffsetY.Enabled = this.verticalBarWithOffsetY.Checked;
             this.useAverageSegment.Enabled = !this.userChanged.Checked;
             this.useNextLargestSegSize.Enabled = this.useAverageSegment.Checked && this.useAverageSegment.Enabled;
@@ -778,13 +778,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
             this.horizontalBarCount.Value = hProfile.BarsCount;
             this.horizontalBarCount.Enabled = hProfile.BarPositions.Count > 0;
-            this.horizontalBarOffsetZ.Enabled = hProfile.FrameLayout != FrameType.NoFrame;
+            this.horizontalBarOffsetZ.Enabled = hProfile.FrameLayout != FrameType.Simple;
             this.horizontalBarAverageDistance.Value = hProfile.AverageDistance;
             this.horizontalBarDistance.Value = hProfile.Distance;
             this.horizontalBarFastenerHeight.Enabled = this.horizontalBarWithFastener.Checked;
             this.poleRightSide.Enabled = !this.useSegmentObject3D.Checked;
             this.poleLeftSide.Enabled = !this.useSegmentObject3D.Checked;
-            this.barOverhangEnd.Enabled = hProfile.FrameLayout != FrameType.NoFrame;
+            this.barOverhangEnd.Enabled = hProfile.FrameLayout != FrameType.Simple;
             this.horizontalBarCount.Enabled = this.horizontalBarUseCount.Checked;
             this.horizontalBarDistance.Enabled = this.horizontalBarUseDistance.Checked;
             this.verticalBarOffsetZ.Enabled = this.verticalBarWithOffsetTop.Checked;
@@ -797,19 +797,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             this.verticalBarCount.Enabled = !this.verticalBarUseDistance.Checked;
             this.verticalBarFastenerHeight.Enabled = this.verticalBarWithFastener.Checked;
 
-            this.solidFillingHasFastener.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside;
+            this.solidFillingHasFastener.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame;
 
-            this.solidFillingOffsetX.Enabled = (this.curSeg.Filling.SolidFilling.FrameLayout != FrameType.NoFrame);
-            this.solidFillingOffsetZ.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside);
-            this.solidFillingOffsetY.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside);
+            this.solidFillingOffsetX.Enabled = (this.curSeg.Filling.SolidFilling.FrameLayout != FrameType.Simple);
+            this.solidFillingOffsetZ.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame);
+            this.solidFillingOffsetY.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame);
 
-            this.m_PanelFrameGroup.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside;
+            this.m_PanelFrameGroup.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame;
 
-            this.verticalBarWithFastener.Enabled = vProfile.FrameLayout == FrameType.Outside;
-            this.horizontalBarWithFastener.Enabled = hProfile.FrameLayout == FrameType.Outside;
+            this.verticalBarWithFastener.Enabled = vProfile.FrameLayout == FrameType.Frame;
+            this.horizontalBarWithFastener.Enabled = hProfile.FrameLayout == FrameType.Frame;
 
             // A pole base can only be set for poles that do not use a custom profile.
-            this.m_PoleBaseGroup.Enabled = !(this.curSeg.Pole.ProfileType == ProfileType.CustomProfile);
+            this.m_PoleBaseGroup.Enabled = !(this.curSeg.Pole.ProfileType == ProfileType.Object3D);
             this.poleBaseParam.Enabled = this.poleUseBase.Checked;
 
             // For a pole fixed at the wall, the base is turned sideways, so the three size fields
@@ -820,15 +820,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             this.swapPoleBaseDir.Enabled = this.curSeg.Pole.FixedAtWall;
             this.poleDistanceBottom.Enabled = this.polePosWallRadio.Checked;
 
-            solidFillingBottomLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside ? Resources.Strings.strDistanceFrameBottom : Resources.Strings.strDistanceBottom;
-            this.solidFillingHandrailLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside ? Resources.Strings.strDistanceFrameHandrail : Resources.Strings.strDistanceHandrail;
+            solidFillingBottomLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame ? Resources.Strings.strDistanceFrameBottom : Resources.Strings.strDistanceBottom;
+            this.solidFillingHandrailLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame ? Resources.Strings.strDistanceFrameHandrail : Resources.Strings.strDistanceHandrail;
             m_HandrailGroup.Enabled = props.WithHandrail;
             handrailProfileSelector.Enabled = props.WithHandrail;
             connectorProfileSelector.Enabled = props.WithHandrail;
 
             switch (this.curSeg.Filling.FillingType)
             {
-                case FillingType.FrameFill:
+                case FillingType.Grid:
                     {
                         this.m_BarTab.Enabled = true;
                         this.m_TubeTab.Enabled = true;
@@ -845,14 +845,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         this.frameHProfile.Enabled = true;
                         // The horizontal frame options None and Outside are only offered for 3D
                         // path planes. Inside is always offered.
-                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
+                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
                         this.horizontalFrameInside.Enabled = true;
-                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
+                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
                         this.m_HorizontalBarGroup.Enabled = true;
                         this.m_PanelFrameGroup.Enabled = false;
                         break;
                     }
-                case FillingType.Bar:
+                case FillingType.Horizontal:
                     {
                         this.frameVProfile.Enabled = false;
                         this.barVProfile.Enabled = false;
@@ -869,12 +869,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         this.m_HorizontalBarGroup.Enabled = true;
                         this.barHProfile.Enabled = true;
                         this.frameHProfile.Enabled = true;
-                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
+                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
                         this.horizontalFrameInside.Enabled = true;
-                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
+                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
                         break;
                     }
-                case FillingType.Tube:
+                case FillingType.Vertical:
                     {
                         this.m_HorizontalBarGroup.Enabled = false;
                         this.barHProfile.Enabled = false;
@@ -896,7 +896,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         this.m_VerticalBarGroup.Enabled = true;
                         break;
                     }
-                case FillingType.Panel:
+                case FillingType.Solid:
                     {
                         this.m_PanelGroup.Enabled = true;
                         this.panelFrameProfile.Enabled = true;
@@ -919,9 +919,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         break;
                     }
             }
-            this.barFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Bar;
-            this.tubeFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Tube;
-            this.panelFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Panel;
+            this.barFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Horizontal;
+            this.tubeFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Vertical;
+            this.panelFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Solid;
             // The checkbox for the current filling type is disabled, so it cannot be cleared.
             // Another type is chosen by checking a different box.
             this.barFillCheck.Enabled = !this.barFillCheck.Checked;
@@ -1027,38 +1027,38 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
             if (sender == this.barFillCheck && this.barFillCheck.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Bar;
+                this.curSeg.Filling.FillingType = FillingType.Horizontal;
             }
             else if (sender == this.tubeFillCheck && this.tubeFillCheck.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Tube;
+                this.curSeg.Filling.FillingType = FillingType.Vertical;
             }
             else if (sender == this.panelFillCheck && this.panelFillCheck.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Panel;
+                this.curSeg.Filling.FillingType = FillingType.Solid;
             }
             else if (sender == this.fillingTypeBarFill && this.fillingTypeBarFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Bar;
+                this.curSeg.Filling.FillingType = FillingType.Horizontal;
             }
             else if (sender == this.fillingTypeTubeFill && this.fillingTypeTubeFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Tube;
+                this.curSeg.Filling.FillingType = FillingType.Vertical;
             }
             else if (sender == this.fillingTypePanelFill && this.fillingTypePanelFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Panel;
+                this.curSeg.Filling.FillingType = FillingType.Solid;
             }
             else if (sender == this.fillingTypeFrameFill && this.fillingTypeFrameFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.FrameFill;
+                this.curSeg.Filling.FillingType = FillingType.Grid;
             }
             // The four radio buttons are set again from the stored type, so the checkboxes and
             // radio buttons always show the same filling type.
-            this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Bar;
-            this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Panel;
-            this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Tube;
-            this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.FrameFill;
+            this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Horizontal;
+            this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Solid;
+            this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Vertical;
+            this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.Grid;
             this.updatingDialogData = oldState;
 
             base.OnDialogPageChanged(sender, e);
@@ -1095,7 +1095,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // The filling width is the segment width minus two pole widths. For example, a
                 // width of 2.00 with 0.04 poles gives 1.92.
                 Vector3 size = new Vector3(this.curSeg.Width, this.curSeg.Depth, this.curSeg.Height);
-                size -= this.curSeg.Pole.Size.x * 2;
+                size.x -= this.curSeg.Pole.Size.x * 2;
                 this.curSeg.Filling.Size.x = size.x;
                 this.curSeg.Filling.SolidFilling.Size.x = size.x;
             }
@@ -1122,7 +1122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             {
                 // The horizontal bars are lowered by the handrail offset only when they have no
                 // frame and a handrail with a connector is used.
-                double topOffz = this.curSeg.Filling.HorizontalGrid.FrameLayout == FrameType.NoFrame && this.props.WithHandrail && this.curSeg.Handrail.WithConnector ? this.curSeg.Handrail.OffsetZ : 0;
+                double topOffz = this.curSeg.Filling.HorizontalGrid.FrameLayout == FrameType.Simple && this.props.WithHandrail && this.curSeg.Handrail.WithConnector ? this.curSeg.Handrail.OffsetZ : 0;
                 this.curSeg.Filling.HorizontalGrid.LoadAndScaleObject3D(barHProfile.ChangeFile, new Line3(Vector3.zeroVector, new Vector3(this.curSeg.Filling.HorizontalGrid.Size.x, 0, 0)), topOffz, this.curSeg.Filling.HorizontalGrid.ObjectNode);
             }
             else
@@ -1131,7 +1131,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // pole width. The comparison is exact, so Bounding combined with Left or Right
                 // does not add it.
                 this.curSeg.Filling.VerticalGrid.LoadAndScaleObject3D(barVProfile.ChangeFile, 
-                    new Line3(Vector3.zeroVector, new Vector3(this.curSeg.Filling.VerticalGrid.Size.x +(this.props.PoleOptions==PoleSettings.Bounding ?this.curSeg.Pole.Width : 0), 0,0)), 0.0,
+                    new Line3(Vector3.zeroVector, new Vector3(this.curSeg.Filling.VerticalGrid.Size.x +(this.props.PoleOptions==PoleSettings.WithPoles ?this.curSeg.Pole.Width : 0), 0,0)), 0.0,
                     this.curSeg.Filling.VerticalGrid.ObjectNode);
             }
             this.OnDialogPageChanged(sender, e);
@@ -1139,7 +1139,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
         private void poleModified_Changed(object sender, EventArgs e)
         {
-            if (this.curSeg.Pole.ProfileType == ProfileType.CustomProfile)
+            if (this.curSeg.Pole.ProfileType == ProfileType.Object3D)
             {
                 // Only custom pole profiles need their 3D node loaded again along the segment
                 // line.
@@ -1164,15 +1164,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.curSeg.Filling.HorizontalGrid.Distance = this.horizontalBarDistance.Value;
             // Horizontal bars are rebuilt only for bar and frame filling, and vertical bars only
             // for tube and frame filling, because those are the filling types that use each grid.
-            if (this.curSeg.Filling.FillingType == FillingType.FrameFill ||
-                this.curSeg.Filling.FillingType == FillingType.Bar)
+            if (this.curSeg.Filling.FillingType == FillingType.Grid ||
+                this.curSeg.Filling.FillingType == FillingType.Horizontal)
                 this.curSeg.Filling.HorizontalGrid.RebuildBars();
             this.curSeg.Filling.VerticalGrid.Average = this.verticalBarAverage.Checked;
             this.curSeg.Filling.VerticalGrid.BarsCount = (int)(this.verticalBarUseCount.Checked ? this.verticalBarCount.Value : -1);
             if (this.verticalBarUseDistance.Checked)
                 this.curSeg.Filling.VerticalGrid.Distance = this.verticalBarDistance.Value;
-            if (this.curSeg.Filling.FillingType == FillingType.FrameFill ||
-                this.curSeg.Filling.FillingType == FillingType.Tube)
+            if (this.curSeg.Filling.FillingType == FillingType.Grid ||
+                this.curSeg.Filling.FillingType == FillingType.Vertical)
                 this.curSeg.Filling.VerticalGrid.RebuildBars();
 
             this.updatingDialogData = false;
@@ -1270,7 +1270,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
         void pictureBox5_FilesChanged(object sender, FileChangedEventArgs e)
         {
             // The object path is stored relative to the default triangular grid paths.
-            this.props.ObjFile = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetRelativePath(objectFileSelector.File);
+            this.props.ObjFile = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetRelativePath(objectFileSelector.File);
             OnDialogPageChanged(sender, e);
         }
 
@@ -1289,7 +1289,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
         void finalFileSelector_FilesChanged(object sender, FileChangedEventArgs e)
         {
-            this.props.FinalFile = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetRelativePath(finalFileSelector.File);
+            this.props.FinalFile = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetRelativePath(finalFileSelector.File);
             OnDialogPageChanged(sender, e);
         }
 
@@ -1415,7 +1415,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             // The same handler serves both buttons. The final object button edits FinalFile, and
             // the segment object button edits ObjFile.
             bool end = sender == this.finalObjectButton;
-            CyOpenFileDialog objectfile = new CyOpenFileDialog(CyFileType.TriangularGrid);
+            CyOpenFileDialog objectfile = new CyOpenFileDialog(CyFileType.Mesh);
             objectfile.InitialFolder = new FileSystemFolder(Path.GetDirectoryName(Path.Combine(GlobalConfig.CatalogPath, end ? this.props.FinalFile : this.props.ObjFile)));
             if (DialogResult.OK == objectfile.ShowDialog(CyCore.Application.MDIWindow))
             {
@@ -1428,9 +1428,1064 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             }
             // This runs whether the dialog was confirmed or cancelled, and sets FinalFile again
             // from the final file selector as a relative path.
-            props.FinalFile = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetRelativePath(finalFileSelector.File);
+            props.FinalFile = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetRelativePath(finalFileSelector.File);
         }
 
         #endregion
+
+		/// <summary>
+		/// Creates the page's controls in a plain layout: each label with its control on one row,
+		/// top to bottom, and connects their events.
+		/// </summary>
+		private void InitializeComponent()
+		{
+			this.components = new System.ComponentModel.Container();
+			this.m_AllSegmentsGroupBox = new GroupBox();
+			this.m_preview = new TorvolioPreview();
+			this.m_BaseSettingsTabCtrl = new TabControl();
+			this.m_RailingTab = new TabPage();
+			this.m_SegmentsTab = new TabPage();
+			this.m_PoleTab = new TabPage();
+			this.m_FillingTab = new TabPage();
+			this.handrailMaterialLabel = new Label();
+			this.handrailMaterialSelector = new AECMaterialSelector();
+			this.handrailTextureTransformSelector = new TextureTransformSelector();
+			this.handrailOffsetZLabel = new Label();
+			this.handrailOffsetZ = new NumericEditor();
+			this.segmentLengthLabel = new Label();
+			this.segmentLength = new NumericEditor();
+			this.m_PoleDistanceGroupBox = new GroupBox();
+			this.poleDistanceBottomLabel = new Label();
+			this.poleDistanceBottom = new NumericEditor();
+			this.handrailProfileSelector = new ProfileControl();
+			this.m_FillingTabCtrl = new TabControl();
+			this.m_TubeTab = new TabPage();
+			this.m_BarTab = new TabPage();
+			this.m_FrameTab = new TabPage();
+			this.m_VerticalBarGroup = new GroupBox();
+			this.verticalBarDistance = new NumericEditor();
+			this.verticalBarOffsetY = new NumericEditor();
+			this.m_BarMatParameterGroup = new GroupBox();
+			this.m_BarContGroup = new GroupBox();
+			this.solidFillingWidthLabel = new Label();
+			this.solidFillingHeightLabel = new Label();
+			this.solidFillingWidth = new NumericEditor();
+			this.solidFillingHeight = new NumericEditor();
+			this.railingHeight = new NumericEditor();
+			this.m_HorizontalBarGroup = new GroupBox();
+			this.horizontalBarAverageDistance = new NumericEditor();
+			this.horizontalBarCount = new NumericEditor();
+			this.horizontalBarAverage = new CheckBox();
+			this.railingHeightLabel = new Label();
+			this.useHandrail = new CheckBox();
+			this.boundingPoles = new CheckBox();
+			this.m_PoleProfileGroup = new GroupBox();
+			this.poleProfileSelector = new ProfileControl();
+			this.poleTextureTransformSelector = new TextureTransformSelector();
+			this.poleMaterialLabel = new Label();
+			this.poleMaterialSelector = new AECMaterialSelector();
+			this.m_CatalogGroup = new GroupBox();
+			this.railingCatalogSelector = new CatalogFileSelector();
+			this.objectFileSelector = new CatalogFileSelector();
+			this.segmentObjectTextLabel = new Label();
+			this.useAverageSegment = new CheckBox();
+			this.m_HandrailGroup = new GroupBox();
+			this.verticalBarCount = new NumericEditor();
+			this.verticalBarAverage = new CheckBox();
+			this.horizontalBarOffsetY = new NumericEditor();
+			this.verticalBarWithOffsetX = new CheckBox();
+			this.verticalBarOffsetX = new NumericEditor();
+			this.horizontalBarWithOffsetX = new CheckBox();
+			this.horizontalBarOffsetX = new NumericEditor();
+			this.verticalBarWithOffsetY = new CheckBox();
+			this.horizontalBarOffsetZLabel = new Label();
+			this.horizontalBarOffsetZ = new NumericEditor();
+			this.verticalBarOffsetZ = new NumericEditor();
+			this.verticalBarWithOffsetTop = new CheckBox();
+			this.verticalBarTextureLabel = new Label();
+			this.verticalBarTextureTransformSelector = new TextureTransformSelector();
+			this.verticalBarMaterialLabel = new Label();
+			this.verticalBarMaterialSelector = new AECMaterialSelector();
+			this.horizontalBarTextureTransformSelector = new TextureTransformSelector();
+			this.horizontalBarMaterialLabel = new Label();
+			this.horizontalBarMaterialSelector = new AECMaterialSelector();
+			this.m_HorizontalBarDistanceGroup = new GroupBox();
+			this.horizontalBarDistance = new NumericEditor();
+			this.frameHProfile = new ProfileControl();
+			this.barVProfile = new ProfileControl();
+			this.frameVProfile = new ProfileControl();
+			this.m_FrameProfileGroup = new GroupBox();
+			this.barHProfile = new ProfileControl();
+			this.verticalBarAverageDistance = new NumericEditor();
+			this.loadRailingTextLabel = new Label();
+			this.saveRailingButton = new Button();
+			this.panelFillPicture = new PictureBox();
+			this.frameFillPicture = new PictureBox();
+			this.barFillPicture = new PictureBox();
+			this.tubeFillPicture = new PictureBox();
+			this.fillingTypePanelFill = new RadioButton();
+			this.fillingTypeFrameFill = new RadioButton();
+			this.fillingTypeBarFill = new RadioButton();
+			this.fillingTypeTubeFill = new RadioButton();
+			this.useConnector = new RadioButton();
+			this.noConnector = new RadioButton();
+			this.useConnectorPicture = new PictureBox();
+			this.noConnectorPicture = new PictureBox();
+			this.connectorProfileSelector = new ProfileControl();
+			this.polePosWallRadio = new RadioButton();
+			this.polePosTopRadio = new RadioButton();
+			this.polePosWallPicture = new PictureBox();
+			this.polePosTopPicture = new PictureBox();
+			this.noSegmentsRadio = new RadioButton();
+			this.withSegmentsRadio = new RadioButton();
+			this.m_PoleBaseGroup = new GroupBox();
+			this.poleBasePic = new PictureBox();
+			this.poleUseBase = new CheckBox();
+			this.poleBaseParam = new Panel();
+			this.poleBasicRect = new RadioButton();
+			this.poleBasicCircle = new RadioButton();
+			this.poleBaseSizeY = new NumericEditor();
+			this.poleBaseSizeYLabel = new Label();
+			this.poleBaseSizeZ = new NumericEditor();
+			this.poleBaseSizeZLabel = new Label();
+			this.barOverhangStartLabel = new Label();
+			this.barOverhangStart = new NumericEditor();
+			this.barOverhangEnd = new NumericEditor();
+			this.barOverhangEndLabel = new Label();
+			this.verticalBarUseDistance = new RadioButton();
+			this.verticalBarUseCount = new RadioButton();
+			this.saveFile3D = new CheckBox();
+			this.poleRightSide = new CheckBox();
+			this.poleLeftSide = new CheckBox();
+			this.segmentSizePanel = new Panel();
+			this.userChanged = new CheckBox();
+			this.m_VerticalFrameGroup = new GroupBox();
+			this.verticalFrameOutsidePicture = new PictureBox();
+			this.verticalFrameInsidePicture = new PictureBox();
+			this.verticalFrameNonePicture = new PictureBox();
+			this.verticalFrameOutside = new RadioButton();
+			this.verticalFrameInside = new RadioButton();
+			this.verticalFrameNone = new RadioButton();
+			this.m_PanelTab = new TabPage();
+			this.m_PanelFrameGroup = new GroupBox();
+			this.horizontalFrameOutsidePicture = new PictureBox();
+			this.horizontalFrameInsidePicture = new PictureBox();
+			this.horizontalFrameNonePicture = new PictureBox();
+			this.horizontalFrameOutside = new RadioButton();
+			this.horizontalFrameInside = new RadioButton();
+			this.horizontalFrameNone = new RadioButton();
+			this.panelFrameProfile = new ProfileControl();
+			this.m_SolidFramePosGroup = new GroupBox();
+			this.solidFrameOutsidePicture = new PictureBox();
+			this.solidFrameInsidePicture = new PictureBox();
+			this.solidFrameNonePicture = new PictureBox();
+			this.solidFrameOutside = new RadioButton();
+			this.solidFrameInside = new RadioButton();
+			this.solidFrameNone = new RadioButton();
+			this.solidFillingHandrailLabel = new Label();
+			this.frameSolidOffsetY = new NumericEditor();
+			this.frameSolidOffsetZLabel = new Label();
+			this.frameSolidOffsetZ = new NumericEditor();
+			this.horizontalBarWithFastener = new CheckBox();
+			this.verticalBarWithFastener = new CheckBox();
+			this.useCurrentSegmentData = new CheckBox();
+			this.horizontalBarUseDistance = new RadioButton();
+			this.horizontalBarUseCount = new RadioButton();
+			this.verticalBarFastenerHeightLabel = new Label();
+			this.verticalBarFastenerHeight = new NumericEditor();
+			this.horizontalBarFastenerHeightLabel = new Label();
+			this.horizontalBarFastenerHeight = new NumericEditor();
+			this.useSegmentObject3D = new CheckBox();
+			this.customFillingSelector = new CatalogFileSelector();
+			this.solidPanelRadio = new RadioButton();
+			this.finalFileSelector = new CatalogFileSelector();
+			this.finalObjectTextLabel = new Label();
+			this.useSegmentLengthRadio = new RadioButton();
+			this.useNextLargestSegSize = new RadioButton();
+			this.m_DistanceGroup = new GroupBox();
+			this.distanceToLevel = new NumericEditor();
+			this.distanceToLevelLabel = new Label();
+			this.railingDistance = new NumericEditor();
+			this.railingDistanceLabel = new Label();
+			this.poleBaseSizeX = new NumericEditor();
+			this.poleBaseSizeXLabel = new Label();
+			this.m_PanelGroup = new GroupBox();
+			this.panelTextureTransformSelector = new TextureTransformSelector();
+			this.solidFillingHasFastener = new CheckBox();
+			this.solidFillingOffsetZ = new NumericEditor();
+			this.solidFillingOffsetZLabel = new Label();
+			this.solidFillingSizeY = new NumericEditor();
+			this.solidFillingSizeYLabel = new Label();
+			this.solidFillingOffsetY = new NumericEditor();
+			this.panelFrameTextureTransformSelector = new TextureTransformSelector();
+			this.panelMaterialLabel = new Label();
+			this.solidFillingBottomLabel = new Label();
+			this.panelMaterialSelector = new AECMaterialSelector();
+			this.solidFillingOffsetXLabel = new Label();
+			this.solidFillingOffsetX = new NumericEditor();
+			this.m_FillingTypeGroup = new GroupBox();
+			this.swapPoleBaseDir = new CheckBox();
+			this.tubeFillCheck = new CheckBox();
+			this.barFillCheck = new CheckBox();
+			this.panelFillCheck = new CheckBox();
+			this.m_RopeGroup = new GroupBox();
+			this.ropeMaterialLabel = new Label();
+			this.ropeTextureTransformSelector = new TextureTransformSelector();
+			this.ropeMaterialSelector = new AECMaterialSelector();
+			this.loadRailingButton = new Button();
+			this.finalObjectButton = new Button();
+			this.segmentObjectButton = new Button();
+			this.SuspendLayout();
+			int top = 8;
+			this.m_preview.Name = "m_preview";
+			this.m_preview.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.m_preview);
+			top += 26;
+			this.handrailMaterialSelector.Name = "handrailMaterialSelector";
+			this.handrailMaterialSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.handrailMaterialSelector);
+			top += 26;
+			this.handrailTextureTransformSelector.Name = "handrailTextureTransformSelector";
+			this.handrailTextureTransformSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.handrailTextureTransformSelector);
+			top += 26;
+			this.handrailOffsetZ.Name = "handrailOffsetZ";
+			this.handrailOffsetZ.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.handrailOffsetZ);
+			top += 26;
+			this.segmentLength.Name = "segmentLength";
+			this.segmentLength.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.segmentLength);
+			top += 26;
+			this.poleDistanceBottom.Name = "poleDistanceBottom";
+			this.poleDistanceBottom.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleDistanceBottom);
+			top += 26;
+			this.handrailProfileSelector.Name = "handrailProfileSelector";
+			this.handrailProfileSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.handrailProfileSelector);
+			top += 26;
+			this.verticalBarDistance.Name = "verticalBarDistance";
+			this.verticalBarDistance.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarDistance);
+			top += 26;
+			this.verticalBarOffsetY.Name = "verticalBarOffsetY";
+			this.verticalBarOffsetY.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarOffsetY);
+			top += 26;
+			this.solidFillingWidth.Name = "solidFillingWidth";
+			this.solidFillingWidth.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFillingWidth);
+			top += 26;
+			this.solidFillingHeight.Name = "solidFillingHeight";
+			this.solidFillingHeight.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFillingHeight);
+			top += 26;
+			this.railingHeight.Name = "railingHeight";
+			this.railingHeight.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.railingHeight);
+			top += 26;
+			this.horizontalBarAverageDistance.Name = "horizontalBarAverageDistance";
+			this.horizontalBarAverageDistance.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarAverageDistance);
+			top += 26;
+			this.horizontalBarCount.Name = "horizontalBarCount";
+			this.horizontalBarCount.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarCount);
+			top += 26;
+			this.horizontalBarAverage.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarAverage");
+			this.horizontalBarAverage.Name = "horizontalBarAverage";
+			this.horizontalBarAverage.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarAverage);
+			top += 26;
+			this.useHandrail.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.useHandrail");
+			this.useHandrail.Name = "useHandrail";
+			this.useHandrail.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useHandrail);
+			top += 26;
+			this.boundingPoles.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.boundingPoles");
+			this.boundingPoles.Name = "boundingPoles";
+			this.boundingPoles.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.boundingPoles);
+			top += 26;
+			this.poleProfileSelector.Name = "poleProfileSelector";
+			this.poleProfileSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleProfileSelector);
+			top += 26;
+			this.poleTextureTransformSelector.Name = "poleTextureTransformSelector";
+			this.poleTextureTransformSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleTextureTransformSelector);
+			top += 26;
+			this.poleMaterialSelector.Name = "poleMaterialSelector";
+			this.poleMaterialSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleMaterialSelector);
+			top += 26;
+			this.railingCatalogSelector.Name = "railingCatalogSelector";
+			this.railingCatalogSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.railingCatalogSelector);
+			top += 26;
+			this.objectFileSelector.Name = "objectFileSelector";
+			this.objectFileSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.objectFileSelector);
+			top += 26;
+			this.useAverageSegment.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.useAverageSegment");
+			this.useAverageSegment.Name = "useAverageSegment";
+			this.useAverageSegment.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useAverageSegment);
+			top += 26;
+			this.verticalBarCount.Name = "verticalBarCount";
+			this.verticalBarCount.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarCount);
+			top += 26;
+			this.verticalBarAverage.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarAverage");
+			this.verticalBarAverage.Name = "verticalBarAverage";
+			this.verticalBarAverage.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarAverage);
+			top += 26;
+			this.horizontalBarOffsetY.Name = "horizontalBarOffsetY";
+			this.horizontalBarOffsetY.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarOffsetY);
+			top += 26;
+			this.verticalBarWithOffsetX.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarWithOffsetX");
+			this.verticalBarWithOffsetX.Name = "verticalBarWithOffsetX";
+			this.verticalBarWithOffsetX.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarWithOffsetX);
+			top += 26;
+			this.verticalBarOffsetX.Name = "verticalBarOffsetX";
+			this.verticalBarOffsetX.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarOffsetX);
+			top += 26;
+			this.horizontalBarWithOffsetX.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarWithOffsetX");
+			this.horizontalBarWithOffsetX.Name = "horizontalBarWithOffsetX";
+			this.horizontalBarWithOffsetX.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarWithOffsetX);
+			top += 26;
+			this.horizontalBarOffsetX.Name = "horizontalBarOffsetX";
+			this.horizontalBarOffsetX.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarOffsetX);
+			top += 26;
+			this.verticalBarWithOffsetY.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarWithOffsetY");
+			this.verticalBarWithOffsetY.Name = "verticalBarWithOffsetY";
+			this.verticalBarWithOffsetY.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarWithOffsetY);
+			top += 26;
+			this.horizontalBarOffsetZ.Name = "horizontalBarOffsetZ";
+			this.horizontalBarOffsetZ.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarOffsetZ);
+			top += 26;
+			this.verticalBarOffsetZ.Name = "verticalBarOffsetZ";
+			this.verticalBarOffsetZ.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarOffsetZ);
+			top += 26;
+			this.verticalBarWithOffsetTop.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarWithOffsetTop");
+			this.verticalBarWithOffsetTop.Name = "verticalBarWithOffsetTop";
+			this.verticalBarWithOffsetTop.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarWithOffsetTop);
+			top += 26;
+			this.verticalBarTextureTransformSelector.Name = "verticalBarTextureTransformSelector";
+			this.verticalBarTextureTransformSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarTextureTransformSelector);
+			top += 26;
+			this.verticalBarMaterialSelector.Name = "verticalBarMaterialSelector";
+			this.verticalBarMaterialSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarMaterialSelector);
+			top += 26;
+			this.horizontalBarTextureTransformSelector.Name = "horizontalBarTextureTransformSelector";
+			this.horizontalBarTextureTransformSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarTextureTransformSelector);
+			top += 26;
+			this.horizontalBarMaterialSelector.Name = "horizontalBarMaterialSelector";
+			this.horizontalBarMaterialSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarMaterialSelector);
+			top += 26;
+			this.horizontalBarDistance.Name = "horizontalBarDistance";
+			this.horizontalBarDistance.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarDistance);
+			top += 26;
+			this.frameHProfile.Name = "frameHProfile";
+			this.frameHProfile.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.frameHProfile);
+			top += 26;
+			this.barVProfile.Name = "barVProfile";
+			this.barVProfile.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.barVProfile);
+			top += 26;
+			this.frameVProfile.Name = "frameVProfile";
+			this.frameVProfile.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.frameVProfile);
+			top += 26;
+			this.barHProfile.Name = "barHProfile";
+			this.barHProfile.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.barHProfile);
+			top += 26;
+			this.verticalBarAverageDistance.Name = "verticalBarAverageDistance";
+			this.verticalBarAverageDistance.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarAverageDistance);
+			top += 26;
+			this.saveRailingButton.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.saveRailingButton");
+			this.saveRailingButton.Name = "saveRailingButton";
+			this.saveRailingButton.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.saveRailingButton);
+			top += 26;
+			this.panelFillPicture.Name = "panelFillPicture";
+			this.panelFillPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.panelFillPicture);
+			top += 26;
+			this.frameFillPicture.Name = "frameFillPicture";
+			this.frameFillPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.frameFillPicture);
+			top += 26;
+			this.barFillPicture.Name = "barFillPicture";
+			this.barFillPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.barFillPicture);
+			top += 26;
+			this.tubeFillPicture.Name = "tubeFillPicture";
+			this.tubeFillPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.tubeFillPicture);
+			top += 26;
+			this.fillingTypePanelFill.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.fillingTypePanelFill");
+			this.fillingTypePanelFill.Name = "fillingTypePanelFill";
+			this.fillingTypePanelFill.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.fillingTypePanelFill);
+			top += 26;
+			this.fillingTypeFrameFill.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.fillingTypeFrameFill");
+			this.fillingTypeFrameFill.Name = "fillingTypeFrameFill";
+			this.fillingTypeFrameFill.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.fillingTypeFrameFill);
+			top += 26;
+			this.fillingTypeBarFill.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.fillingTypeBarFill");
+			this.fillingTypeBarFill.Name = "fillingTypeBarFill";
+			this.fillingTypeBarFill.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.fillingTypeBarFill);
+			top += 26;
+			this.fillingTypeTubeFill.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.fillingTypeTubeFill");
+			this.fillingTypeTubeFill.Name = "fillingTypeTubeFill";
+			this.fillingTypeTubeFill.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.fillingTypeTubeFill);
+			top += 26;
+			this.useConnector.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.useConnector");
+			this.useConnector.Name = "useConnector";
+			this.useConnector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useConnector);
+			top += 26;
+			this.noConnector.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.noConnector");
+			this.noConnector.Name = "noConnector";
+			this.noConnector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.noConnector);
+			top += 26;
+			this.useConnectorPicture.Name = "useConnectorPicture";
+			this.useConnectorPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useConnectorPicture);
+			top += 26;
+			this.noConnectorPicture.Name = "noConnectorPicture";
+			this.noConnectorPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.noConnectorPicture);
+			top += 26;
+			this.connectorProfileSelector.Name = "connectorProfileSelector";
+			this.connectorProfileSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.connectorProfileSelector);
+			top += 26;
+			this.polePosWallRadio.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.polePosWallRadio");
+			this.polePosWallRadio.Name = "polePosWallRadio";
+			this.polePosWallRadio.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.polePosWallRadio);
+			top += 26;
+			this.polePosTopRadio.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.polePosTopRadio");
+			this.polePosTopRadio.Name = "polePosTopRadio";
+			this.polePosTopRadio.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.polePosTopRadio);
+			top += 26;
+			this.polePosWallPicture.Name = "polePosWallPicture";
+			this.polePosWallPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.polePosWallPicture);
+			top += 26;
+			this.polePosTopPicture.Name = "polePosTopPicture";
+			this.polePosTopPicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.polePosTopPicture);
+			top += 26;
+			this.noSegmentsRadio.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.noSegmentsRadio");
+			this.noSegmentsRadio.Name = "noSegmentsRadio";
+			this.noSegmentsRadio.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.noSegmentsRadio);
+			top += 26;
+			this.withSegmentsRadio.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.withSegmentsRadio");
+			this.withSegmentsRadio.Name = "withSegmentsRadio";
+			this.withSegmentsRadio.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.withSegmentsRadio);
+			top += 26;
+			this.poleBasePic.Name = "poleBasePic";
+			this.poleBasePic.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleBasePic);
+			top += 26;
+			this.poleUseBase.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleUseBase");
+			this.poleUseBase.Name = "poleUseBase";
+			this.poleUseBase.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleUseBase);
+			top += 26;
+			this.poleBaseParam.Name = "poleBaseParam";
+			this.poleBaseParam.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleBaseParam);
+			top += 26;
+			this.poleBasicRect.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleBasicRect");
+			this.poleBasicRect.Name = "poleBasicRect";
+			this.poleBasicRect.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleBasicRect);
+			top += 26;
+			this.poleBasicCircle.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleBasicCircle");
+			this.poleBasicCircle.Name = "poleBasicCircle";
+			this.poleBasicCircle.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleBasicCircle);
+			top += 26;
+			this.poleBaseSizeY.Name = "poleBaseSizeY";
+			this.poleBaseSizeY.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleBaseSizeY);
+			top += 26;
+			this.poleBaseSizeZ.Name = "poleBaseSizeZ";
+			this.poleBaseSizeZ.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleBaseSizeZ);
+			top += 26;
+			this.barOverhangStart.Name = "barOverhangStart";
+			this.barOverhangStart.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.barOverhangStart);
+			top += 26;
+			this.barOverhangEnd.Name = "barOverhangEnd";
+			this.barOverhangEnd.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.barOverhangEnd);
+			top += 26;
+			this.verticalBarUseDistance.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarUseDistance");
+			this.verticalBarUseDistance.Name = "verticalBarUseDistance";
+			this.verticalBarUseDistance.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarUseDistance);
+			top += 26;
+			this.verticalBarUseCount.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarUseCount");
+			this.verticalBarUseCount.Name = "verticalBarUseCount";
+			this.verticalBarUseCount.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarUseCount);
+			top += 26;
+			this.saveFile3D.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.saveFile3D");
+			this.saveFile3D.Name = "saveFile3D";
+			this.saveFile3D.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.saveFile3D);
+			top += 26;
+			this.poleRightSide.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleRightSide");
+			this.poleRightSide.Name = "poleRightSide";
+			this.poleRightSide.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleRightSide);
+			top += 26;
+			this.poleLeftSide.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleLeftSide");
+			this.poleLeftSide.Name = "poleLeftSide";
+			this.poleLeftSide.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleLeftSide);
+			top += 26;
+			this.segmentSizePanel.Name = "segmentSizePanel";
+			this.segmentSizePanel.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.segmentSizePanel);
+			top += 26;
+			this.userChanged.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.userChanged");
+			this.userChanged.Name = "userChanged";
+			this.userChanged.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.userChanged);
+			top += 26;
+			this.verticalFrameOutsidePicture.Name = "verticalFrameOutsidePicture";
+			this.verticalFrameOutsidePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalFrameOutsidePicture);
+			top += 26;
+			this.verticalFrameInsidePicture.Name = "verticalFrameInsidePicture";
+			this.verticalFrameInsidePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalFrameInsidePicture);
+			top += 26;
+			this.verticalFrameNonePicture.Name = "verticalFrameNonePicture";
+			this.verticalFrameNonePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalFrameNonePicture);
+			top += 26;
+			this.verticalFrameOutside.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalFrameOutside");
+			this.verticalFrameOutside.Name = "verticalFrameOutside";
+			this.verticalFrameOutside.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalFrameOutside);
+			top += 26;
+			this.verticalFrameInside.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalFrameInside");
+			this.verticalFrameInside.Name = "verticalFrameInside";
+			this.verticalFrameInside.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalFrameInside);
+			top += 26;
+			this.verticalFrameNone.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalFrameNone");
+			this.verticalFrameNone.Name = "verticalFrameNone";
+			this.verticalFrameNone.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalFrameNone);
+			top += 26;
+			this.horizontalFrameOutsidePicture.Name = "horizontalFrameOutsidePicture";
+			this.horizontalFrameOutsidePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalFrameOutsidePicture);
+			top += 26;
+			this.horizontalFrameInsidePicture.Name = "horizontalFrameInsidePicture";
+			this.horizontalFrameInsidePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalFrameInsidePicture);
+			top += 26;
+			this.horizontalFrameNonePicture.Name = "horizontalFrameNonePicture";
+			this.horizontalFrameNonePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalFrameNonePicture);
+			top += 26;
+			this.horizontalFrameOutside.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalFrameOutside");
+			this.horizontalFrameOutside.Name = "horizontalFrameOutside";
+			this.horizontalFrameOutside.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalFrameOutside);
+			top += 26;
+			this.horizontalFrameInside.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalFrameInside");
+			this.horizontalFrameInside.Name = "horizontalFrameInside";
+			this.horizontalFrameInside.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalFrameInside);
+			top += 26;
+			this.horizontalFrameNone.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalFrameNone");
+			this.horizontalFrameNone.Name = "horizontalFrameNone";
+			this.horizontalFrameNone.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalFrameNone);
+			top += 26;
+			this.panelFrameProfile.Name = "panelFrameProfile";
+			this.panelFrameProfile.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.panelFrameProfile);
+			top += 26;
+			this.solidFrameOutsidePicture.Name = "solidFrameOutsidePicture";
+			this.solidFrameOutsidePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFrameOutsidePicture);
+			top += 26;
+			this.solidFrameInsidePicture.Name = "solidFrameInsidePicture";
+			this.solidFrameInsidePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFrameInsidePicture);
+			top += 26;
+			this.solidFrameNonePicture.Name = "solidFrameNonePicture";
+			this.solidFrameNonePicture.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFrameNonePicture);
+			top += 26;
+			this.solidFrameOutside.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFrameOutside");
+			this.solidFrameOutside.Name = "solidFrameOutside";
+			this.solidFrameOutside.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFrameOutside);
+			top += 26;
+			this.solidFrameInside.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFrameInside");
+			this.solidFrameInside.Name = "solidFrameInside";
+			this.solidFrameInside.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFrameInside);
+			top += 26;
+			this.solidFrameNone.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFrameNone");
+			this.solidFrameNone.Name = "solidFrameNone";
+			this.solidFrameNone.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFrameNone);
+			top += 26;
+			this.frameSolidOffsetY.Name = "frameSolidOffsetY";
+			this.frameSolidOffsetY.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.frameSolidOffsetY);
+			top += 26;
+			this.frameSolidOffsetZ.Name = "frameSolidOffsetZ";
+			this.frameSolidOffsetZ.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.frameSolidOffsetZ);
+			top += 26;
+			this.horizontalBarWithFastener.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarWithFastener");
+			this.horizontalBarWithFastener.Name = "horizontalBarWithFastener";
+			this.horizontalBarWithFastener.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarWithFastener);
+			top += 26;
+			this.verticalBarWithFastener.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarWithFastener");
+			this.verticalBarWithFastener.Name = "verticalBarWithFastener";
+			this.verticalBarWithFastener.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarWithFastener);
+			top += 26;
+			this.useCurrentSegmentData.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.useCurrentSegmentData");
+			this.useCurrentSegmentData.Name = "useCurrentSegmentData";
+			this.useCurrentSegmentData.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useCurrentSegmentData);
+			top += 26;
+			this.horizontalBarUseDistance.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarUseDistance");
+			this.horizontalBarUseDistance.Name = "horizontalBarUseDistance";
+			this.horizontalBarUseDistance.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarUseDistance);
+			top += 26;
+			this.horizontalBarUseCount.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarUseCount");
+			this.horizontalBarUseCount.Name = "horizontalBarUseCount";
+			this.horizontalBarUseCount.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarUseCount);
+			top += 26;
+			this.verticalBarFastenerHeight.Name = "verticalBarFastenerHeight";
+			this.verticalBarFastenerHeight.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.verticalBarFastenerHeight);
+			top += 26;
+			this.horizontalBarFastenerHeight.Name = "horizontalBarFastenerHeight";
+			this.horizontalBarFastenerHeight.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.horizontalBarFastenerHeight);
+			top += 26;
+			this.useSegmentObject3D.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.useSegmentObject3D");
+			this.useSegmentObject3D.Name = "useSegmentObject3D";
+			this.useSegmentObject3D.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useSegmentObject3D);
+			top += 26;
+			this.customFillingSelector.Name = "customFillingSelector";
+			this.customFillingSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.customFillingSelector);
+			top += 26;
+			this.solidPanelRadio.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidPanelRadio");
+			this.solidPanelRadio.Name = "solidPanelRadio";
+			this.solidPanelRadio.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidPanelRadio);
+			top += 26;
+			this.finalFileSelector.Name = "finalFileSelector";
+			this.finalFileSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.finalFileSelector);
+			top += 26;
+			this.useSegmentLengthRadio.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.useSegmentLengthRadio");
+			this.useSegmentLengthRadio.Name = "useSegmentLengthRadio";
+			this.useSegmentLengthRadio.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useSegmentLengthRadio);
+			top += 26;
+			this.useNextLargestSegSize.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.useNextLargestSegSize");
+			this.useNextLargestSegSize.Name = "useNextLargestSegSize";
+			this.useNextLargestSegSize.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.useNextLargestSegSize);
+			top += 26;
+			this.distanceToLevel.Name = "distanceToLevel";
+			this.distanceToLevel.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.distanceToLevel);
+			top += 26;
+			this.railingDistance.Name = "railingDistance";
+			this.railingDistance.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.railingDistance);
+			top += 26;
+			this.poleBaseSizeX.Name = "poleBaseSizeX";
+			this.poleBaseSizeX.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.poleBaseSizeX);
+			top += 26;
+			this.panelTextureTransformSelector.Name = "panelTextureTransformSelector";
+			this.panelTextureTransformSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.panelTextureTransformSelector);
+			top += 26;
+			this.solidFillingHasFastener.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingHasFastener");
+			this.solidFillingHasFastener.Name = "solidFillingHasFastener";
+			this.solidFillingHasFastener.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFillingHasFastener);
+			top += 26;
+			this.solidFillingOffsetZ.Name = "solidFillingOffsetZ";
+			this.solidFillingOffsetZ.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFillingOffsetZ);
+			top += 26;
+			this.solidFillingSizeY.Name = "solidFillingSizeY";
+			this.solidFillingSizeY.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFillingSizeY);
+			top += 26;
+			this.solidFillingOffsetY.Name = "solidFillingOffsetY";
+			this.solidFillingOffsetY.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFillingOffsetY);
+			top += 26;
+			this.panelFrameTextureTransformSelector.Name = "panelFrameTextureTransformSelector";
+			this.panelFrameTextureTransformSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.panelFrameTextureTransformSelector);
+			top += 26;
+			this.panelMaterialSelector.Name = "panelMaterialSelector";
+			this.panelMaterialSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.panelMaterialSelector);
+			top += 26;
+			this.solidFillingOffsetX.Name = "solidFillingOffsetX";
+			this.solidFillingOffsetX.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.solidFillingOffsetX);
+			top += 26;
+			this.swapPoleBaseDir.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.swapPoleBaseDir");
+			this.swapPoleBaseDir.Name = "swapPoleBaseDir";
+			this.swapPoleBaseDir.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.swapPoleBaseDir);
+			top += 26;
+			this.tubeFillCheck.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.tubeFillCheck");
+			this.tubeFillCheck.Name = "tubeFillCheck";
+			this.tubeFillCheck.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.tubeFillCheck);
+			top += 26;
+			this.barFillCheck.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.barFillCheck");
+			this.barFillCheck.Name = "barFillCheck";
+			this.barFillCheck.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.barFillCheck);
+			top += 26;
+			this.panelFillCheck.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.panelFillCheck");
+			this.panelFillCheck.Name = "panelFillCheck";
+			this.panelFillCheck.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.panelFillCheck);
+			top += 26;
+			this.ropeTextureTransformSelector.Name = "ropeTextureTransformSelector";
+			this.ropeTextureTransformSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.ropeTextureTransformSelector);
+			top += 26;
+			this.ropeMaterialSelector.Name = "ropeMaterialSelector";
+			this.ropeMaterialSelector.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.ropeMaterialSelector);
+			top += 26;
+			this.loadRailingButton.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.loadRailingButton");
+			this.loadRailingButton.Name = "loadRailingButton";
+			this.loadRailingButton.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.loadRailingButton);
+			top += 26;
+			this.finalObjectButton.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.finalObjectButton");
+			this.finalObjectButton.Name = "finalObjectButton";
+			this.finalObjectButton.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.finalObjectButton);
+			top += 26;
+			this.segmentObjectButton.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.segmentObjectButton");
+			this.segmentObjectButton.Name = "segmentObjectButton";
+			this.segmentObjectButton.SetBounds(8, top, 332, 21);
+			this.Controls.Add(this.segmentObjectButton);
+			top += 26;
+			this.handrailMaterialLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.handrailMaterialLabel");
+			this.handrailMaterialLabel.Name = "handrailMaterialLabel";
+			this.handrailMaterialLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.handrailMaterialLabel);
+			top += 26;
+			this.handrailOffsetZLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.handrailOffsetZLabel");
+			this.handrailOffsetZLabel.Name = "handrailOffsetZLabel";
+			this.handrailOffsetZLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.handrailOffsetZLabel);
+			top += 26;
+			this.segmentLengthLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.segmentLengthLabel");
+			this.segmentLengthLabel.Name = "segmentLengthLabel";
+			this.segmentLengthLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.segmentLengthLabel);
+			top += 26;
+			this.poleDistanceBottomLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleDistanceBottomLabel");
+			this.poleDistanceBottomLabel.Name = "poleDistanceBottomLabel";
+			this.poleDistanceBottomLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.poleDistanceBottomLabel);
+			top += 26;
+			this.solidFillingWidthLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingWidthLabel");
+			this.solidFillingWidthLabel.Name = "solidFillingWidthLabel";
+			this.solidFillingWidthLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.solidFillingWidthLabel);
+			top += 26;
+			this.solidFillingHeightLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingHeightLabel");
+			this.solidFillingHeightLabel.Name = "solidFillingHeightLabel";
+			this.solidFillingHeightLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.solidFillingHeightLabel);
+			top += 26;
+			this.railingHeightLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.railingHeightLabel");
+			this.railingHeightLabel.Name = "railingHeightLabel";
+			this.railingHeightLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.railingHeightLabel);
+			top += 26;
+			this.poleMaterialLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleMaterialLabel");
+			this.poleMaterialLabel.Name = "poleMaterialLabel";
+			this.poleMaterialLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.poleMaterialLabel);
+			top += 26;
+			this.segmentObjectTextLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.segmentObjectTextLabel");
+			this.segmentObjectTextLabel.Name = "segmentObjectTextLabel";
+			this.segmentObjectTextLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.segmentObjectTextLabel);
+			top += 26;
+			this.horizontalBarOffsetZLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarOffsetZLabel");
+			this.horizontalBarOffsetZLabel.Name = "horizontalBarOffsetZLabel";
+			this.horizontalBarOffsetZLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.horizontalBarOffsetZLabel);
+			top += 26;
+			this.verticalBarTextureLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarTextureLabel");
+			this.verticalBarTextureLabel.Name = "verticalBarTextureLabel";
+			this.verticalBarTextureLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.verticalBarTextureLabel);
+			top += 26;
+			this.verticalBarMaterialLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarMaterialLabel");
+			this.verticalBarMaterialLabel.Name = "verticalBarMaterialLabel";
+			this.verticalBarMaterialLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.verticalBarMaterialLabel);
+			top += 26;
+			this.horizontalBarMaterialLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarMaterialLabel");
+			this.horizontalBarMaterialLabel.Name = "horizontalBarMaterialLabel";
+			this.horizontalBarMaterialLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.horizontalBarMaterialLabel);
+			top += 26;
+			this.loadRailingTextLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.loadRailingTextLabel");
+			this.loadRailingTextLabel.Name = "loadRailingTextLabel";
+			this.loadRailingTextLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.loadRailingTextLabel);
+			top += 26;
+			this.poleBaseSizeYLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleBaseSizeYLabel");
+			this.poleBaseSizeYLabel.Name = "poleBaseSizeYLabel";
+			this.poleBaseSizeYLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.poleBaseSizeYLabel);
+			top += 26;
+			this.poleBaseSizeZLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleBaseSizeZLabel");
+			this.poleBaseSizeZLabel.Name = "poleBaseSizeZLabel";
+			this.poleBaseSizeZLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.poleBaseSizeZLabel);
+			top += 26;
+			this.barOverhangStartLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.barOverhangStartLabel");
+			this.barOverhangStartLabel.Name = "barOverhangStartLabel";
+			this.barOverhangStartLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.barOverhangStartLabel);
+			top += 26;
+			this.barOverhangEndLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.barOverhangEndLabel");
+			this.barOverhangEndLabel.Name = "barOverhangEndLabel";
+			this.barOverhangEndLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.barOverhangEndLabel);
+			top += 26;
+			this.solidFillingHandrailLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingHandrailLabel");
+			this.solidFillingHandrailLabel.Name = "solidFillingHandrailLabel";
+			this.solidFillingHandrailLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.solidFillingHandrailLabel);
+			top += 26;
+			this.frameSolidOffsetZLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.frameSolidOffsetZLabel");
+			this.frameSolidOffsetZLabel.Name = "frameSolidOffsetZLabel";
+			this.frameSolidOffsetZLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.frameSolidOffsetZLabel);
+			top += 26;
+			this.verticalBarFastenerHeightLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.verticalBarFastenerHeightLabel");
+			this.verticalBarFastenerHeightLabel.Name = "verticalBarFastenerHeightLabel";
+			this.verticalBarFastenerHeightLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.verticalBarFastenerHeightLabel);
+			top += 26;
+			this.horizontalBarFastenerHeightLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.horizontalBarFastenerHeightLabel");
+			this.horizontalBarFastenerHeightLabel.Name = "horizontalBarFastenerHeightLabel";
+			this.horizontalBarFastenerHeightLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.horizontalBarFastenerHeightLabel);
+			top += 26;
+			this.finalObjectTextLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.finalObjectTextLabel");
+			this.finalObjectTextLabel.Name = "finalObjectTextLabel";
+			this.finalObjectTextLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.finalObjectTextLabel);
+			top += 26;
+			this.distanceToLevelLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.distanceToLevelLabel");
+			this.distanceToLevelLabel.Name = "distanceToLevelLabel";
+			this.distanceToLevelLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.distanceToLevelLabel);
+			top += 26;
+			this.railingDistanceLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.railingDistanceLabel");
+			this.railingDistanceLabel.Name = "railingDistanceLabel";
+			this.railingDistanceLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.railingDistanceLabel);
+			top += 26;
+			this.poleBaseSizeXLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.poleBaseSizeXLabel");
+			this.poleBaseSizeXLabel.Name = "poleBaseSizeXLabel";
+			this.poleBaseSizeXLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.poleBaseSizeXLabel);
+			top += 26;
+			this.solidFillingOffsetZLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingOffsetZLabel");
+			this.solidFillingOffsetZLabel.Name = "solidFillingOffsetZLabel";
+			this.solidFillingOffsetZLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.solidFillingOffsetZLabel);
+			top += 26;
+			this.solidFillingSizeYLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingSizeYLabel");
+			this.solidFillingSizeYLabel.Name = "solidFillingSizeYLabel";
+			this.solidFillingSizeYLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.solidFillingSizeYLabel);
+			top += 26;
+			this.panelMaterialLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.panelMaterialLabel");
+			this.panelMaterialLabel.Name = "panelMaterialLabel";
+			this.panelMaterialLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.panelMaterialLabel);
+			top += 26;
+			this.solidFillingBottomLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingBottomLabel");
+			this.solidFillingBottomLabel.Name = "solidFillingBottomLabel";
+			this.solidFillingBottomLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.solidFillingBottomLabel);
+			top += 26;
+			this.solidFillingOffsetXLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.solidFillingOffsetXLabel");
+			this.solidFillingOffsetXLabel.Name = "solidFillingOffsetXLabel";
+			this.solidFillingOffsetXLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.solidFillingOffsetXLabel);
+			top += 26;
+			this.ropeMaterialLabel.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.ropeMaterialLabel");
+			this.ropeMaterialLabel.Name = "ropeMaterialLabel";
+			this.ropeMaterialLabel.SetBounds(8, top + 3, 332, 21);
+			this.Controls.Add(this.ropeMaterialLabel);
+			top += 26;
+			this.handrailOffsetZ.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.segmentLength.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.poleDistanceBottom.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarDistance.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarOffsetY.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.solidFillingWidth.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.solidFillingHeight.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.railingHeight.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarAverageDistance.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarCount.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarAverage.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.useHandrail.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.boundingPoles.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.useAverageSegment.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarCount.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarAverage.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarOffsetY.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarWithOffsetX.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarOffsetX.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarWithOffsetX.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarOffsetX.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarWithOffsetY.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarOffsetZ.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarOffsetZ.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarWithOffsetTop.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarDistance.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarAverageDistance.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.fillingTypePanelFill.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.fillingTypeFrameFill.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.fillingTypeBarFill.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.fillingTypeTubeFill.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.useConnector.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.noConnector.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.polePosWallRadio.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.polePosTopRadio.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.noSegmentsRadio.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.withSegmentsRadio.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.poleUseBase.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.poleBasicRect.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.poleBasicCircle.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.poleBaseSizeY.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.poleBaseSizeZ.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.barOverhangStart.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.barOverhangEnd.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarUseDistance.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarUseCount.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.saveFile3D.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.poleRightSide.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.poleLeftSide.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.userChanged.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalFrameOutside.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalFrameInside.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalFrameNone.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalFrameOutside.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalFrameInside.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalFrameNone.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.solidFrameOutside.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.solidFrameInside.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.solidFrameNone.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.frameSolidOffsetY.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.frameSolidOffsetZ.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarWithFastener.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarWithFastener.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.useCurrentSegmentData.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarUseDistance.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarUseCount.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.verticalBarFastenerHeight.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.horizontalBarFastenerHeight.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.useSegmentObject3D.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.solidPanelRadio.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.useSegmentLengthRadio.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.useNextLargestSegSize.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.distanceToLevel.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.railingDistance.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.poleBaseSizeX.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.solidFillingHasFastener.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.solidFillingOffsetZ.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.solidFillingSizeY.ValueChanged += new System.EventHandler(this.controlChanged);
+			this.solidFillingOffsetY.ValueChanged += new System.EventHandler(this.solidFillingOffsetX_ValueChanged);
+			this.solidFillingOffsetX.ValueChanged += new System.EventHandler(this.solidFillingOffsetX_ValueChanged);
+			this.swapPoleBaseDir.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.tubeFillCheck.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.barFillCheck.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.panelFillCheck.CheckedChanged += new System.EventHandler(this.controlChanged);
+			this.railingCatalogSelector.FileChanged += new FileChangedEventHandler(this.panelFilling_FilesChanged);
+			this.objectFileSelector.FileChanged += new FileChangedEventHandler(this.pictureBox5_FilesChanged);
+			this.finalFileSelector.FileChanged += new FileChangedEventHandler(this.finalFileSelector_FilesChanged);
+			this.customFillingSelector.FileChanged += new FileChangedEventHandler(this.controlChanged);
+			this.saveRailingButton.Click += new System.EventHandler(this.saveRailing_FilesChanged);
+			this.loadRailingButton.Click += new System.EventHandler(this.loadRailing_Click);
+			this.finalObjectButton.Click += new System.EventHandler(this.showObject_Click);
+			this.segmentObjectButton.Click += new System.EventHandler(this.showObject_Click);
+			this.FinishingDialogPage += new CyFinishDialogEventHandler(this.OnFinishingDialogPage);
+			this.Name = "BaseRailingPropertiesPage";
+			this.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.Text");
+			this.Size = new System.Drawing.Size(352, top + 8);
+			this.ResumeLayout(false);
+		}
+
     }
 }

@@ -32,7 +32,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			this.adjustAtObjectFlags = SnapOnObjectFlags.Edge;
 
 			// use dynamic visualization cursor
-			this.cursor = new DynamicVisualizationCursor( this, CursorStandard.CursorType.CrossWire );
+			this.cursor = new CursorStandard( this, CursorStandard.CursorType.CrossWire );
 		}
 
 		#region Tool member overrides
@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			}
 			catch ( Exception ex )
 			{
-				CyUtil.Logging.Log( this, ex );
+				Torvolio.PrilaZo.Logging.Log( this, ex );
 			}
 			finally
 			{
@@ -173,10 +173,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 		/// </summary>
 		protected void UpdateCursor()
 		{
-			DynamicVisualizationCursor cur = this.Cursor as DynamicVisualizationCursor;
+			CursorStandard cur = this.Cursor as CursorStandard;
 			if( cur != null )
 			{
-				// This is a no-op unless the cursor is a DynamicVisualizationCursor.
+				// This is a no-op unless the cursor is a CursorStandard.
 				cur.TypeOfCursor = CursorStandard.CursorType.CrossWire;
 				cur.Lines3DClear();
 

@@ -37,7 +37,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // Mirroring about the center line's midpoint keeps the wall where it is while
                 // swapping its ends.
                 document.MirrorObject(CurrentWall, CurrentWall.CenterLine.p1.MidPoint(CurrentWall.CenterLine.p2),
-                    CurrentWall.Direction, CurrentWall.Direction, true);
+                    CurrentWall.Direction, true);
             }
             finally
             {

@@ -148,10 +148,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // The length of the view diagonal is used as the half-length of the guide line, so
                 // it runs past both window edges at any zoom.
                 double distanceTo = vector2_2.GetDistanceTo(p2);
-                if (((Torvolio.CyCore.Tools.Tool)tool).SnapInfo != null && ((Torvolio.CyCore.Tools.SnapDataList)((Torvolio.CyCore.Tools.Tool)tool).SnapInfo).Count > 0 && ((Torvolio.CyCore.Tools.SnapDataList)((Torvolio.CyCore.Tools.Tool)tool).SnapInfo)[0].SnapLine != (Line2)null && (object)viewMap == (object)((Torvolio.CyCore.Tools.Tool)tool).StartViewMap)
+                if (((Torvolio.CyCore.Tools.Tool)tool).SnapInfo != null && ((Torvolio.CyCore.Tools.Tool)tool).SnapInfo.Count > 0 && ((Torvolio.CyCore.Tools.Tool)tool).SnapInfo[0].SnapLine != (Line2)null && (object)viewMap == (object)((Torvolio.CyCore.Tools.Tool)tool).StartViewMap)
                 {
-                    Vector2 vector2_3 = new Vector2(((Torvolio.CyCore.Tools.SnapDataList)((Torvolio.CyCore.Tools.Tool)tool).SnapInfo)[0].SnapLine.p1);
-                    Vector2 v = new Vector2(((Torvolio.CyCore.Tools.SnapDataList)((Torvolio.CyCore.Tools.Tool)tool).SnapInfo)[0].SnapLine.p2).SubtractNormalized(vector2_3);
+                    Vector2 vector2_3 = new Vector2(((Torvolio.CyCore.Tools.Tool)tool).SnapInfo[0].SnapLine.p1);
+                    Vector2 v = new Vector2(((Torvolio.CyCore.Tools.Tool)tool).SnapInfo[0].SnapLine.p2).SubtractNormalized(vector2_3);
                     Vector2 vector2_4 = vector2_3.AddedToPoint(distanceTo, v);
                     Vector2 vector2_5 = vector2_3.AddedToPoint(distanceTo, v.Inverted());
                     Point p1 = viewMap2D.ViewManCtoDC(vector2_4);

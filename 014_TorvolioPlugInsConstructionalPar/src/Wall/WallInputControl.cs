@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					Vector3 vector3 = null;
 					if (viewMap2D != null)
 					{
-						vector3 = viewMap2D.ViewMan2D.ViewManCtoWC(vector2);
+						vector3 = viewMap2D.ViewMan2D.ViewManCtoWC(new Vector3(vector2));
 					}
 					if (viewMap3D != null)
 					{

@@ -931,5 +931,32 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.ResumeLayout(false);
 		}
 		#endregion
+
+
+		/// <summary>
+		/// Creates the controls (InitializeComponentLayout holds the designer's layout) and connects
+		/// their events: sizes and options change the wall, line styles only its drawing.
+		/// </summary>
+		private void InitializeComponent()
+		{
+			InitializeComponentLayout();
+			this.edtWidth.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+			this.edtLength.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+			this.edtHeight.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+			this.edtBearingDepth.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+			this.edtPanelThickness.ValueChanged += new EventHandler(this.OnVisualParamChanged);
+			this.rbHeight.CheckedChanged += new EventHandler(this.OnVisualParamChanged);
+			this.rbHeightAutomatic.CheckedChanged += new EventHandler(this.OnVisualParamChanged);
+			this.chkUseLayoutBearing.CheckedChanged += new EventHandler(this.OnVisualParamChanged);
+			this.chkPositionText.CheckedChanged += new EventHandler(this.OnNonVisualParamChanged);
+			this.cboWallType.SelectedIndexChanged += new EventHandler(this.cboWallType_SelectedIndexChanged);
+			this.cboAdjustment.SelectedIndexChanged += new EventHandler(this.cboAdjustment_SelectedIndexChanging);
+			this.cboWallFace.SelectedIndexChanged += new EventHandler(this.cboWallFace_SelectedIndexChanged);
+			this.btnTransfer.Click += new EventHandler(this.btnTransfer_Click);
+			this.linePropsPreview.PropertiesChanged += new PropertiesChangedEventHandler(this.linePropsPreview_LinePropsPreviewChanged);
+			this.prvRevealLine.PropertiesChanged += new PropertiesChangedEventHandler(this.prvLineProperties_LinePropsPreviewChanged);
+			this.aecTexTransDlg.TextureTransformed += new EventHandler(this.OnTextureTransformed);
+		}
+
 	}
 }

@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       if (props == null)
         return;
       this.GetVisualizationObject();
-      if (props.Grid.GetGridLayout() != null)
+      if (props.Grid.GetSpecialValues() != null)
       {
         if (viewMan is ViewManTopView)
         {
@@ -235,7 +235,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
     private void UpdateContainedObjects()
     {
-      if ((this.IsTreeElement || this.IsPartOfTree) && this.Props.Grid.GetGridLayout() != null)
+      if ((this.IsTreeElement || this.IsPartOfTree) && this.Props.Grid.GetSpecialValues() != null)
       {
         // Only the root of the tree updates the whole tree; an area lower in the tree updates just
         // its own branch.
@@ -373,7 +373,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         SolarAreaProperties props = this.Props;
         if (props == null)
           return (IGeo3D) null;
-        return (IGeo3D) new Poly3((IGeo3D) props.Contour[0]);
+        return (IGeo3D) new Poly3(props.Contour[0]);
       }
     }
 
@@ -384,7 +384,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         SolarAreaProperties props = this.Props;
         if (props == null)
           return (Plane) null;
-        return new Poly3((IGeo3D) props.Contour[0])
+        return new Poly3(props.Contour[0])
         {
           Winding = WindingRule.Clockwise
         }.GetPolygonPlane();
@@ -598,7 +598,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       }
       else
       {
-        double[] gridLayout = props.Grid.GetGridLayout();
+        double[] gridLayout = props.Grid.GetSpecialValues();
         // With no layout there is nothing to place rows against, and the existing rows are left
         // untouched rather than removed.
         if (gridLayout == null || gridLayout.Length < 1)
@@ -847,7 +847,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       int fieldCountY = props.Grid.FieldCountY;
       // While a grid layout exists, or the grid has no fields, only the working plane is shown and
       // no module bodies are built.
-      if (props.Grid.GetGridLayout() != null || fieldCountX == 0 || fieldCountY == 0)
+      if (props.Grid.GetSpecialValues() != null || fieldCountX == 0 || fieldCountY == 0)
       {
         this.visualizationObject.AddChild(this.CreateWorkingPlane(props));
       }

@@ -17,6 +17,7 @@ using System.Resources;
 using System.Runtime.Serialization;
 using Torvolio.PlugIns.SolarPlants.PartsList;
 using Torvolio.PrilaZo.Configuration;
+using Torvolio.PlugIns.SolarPlants.Resources;
 
 namespace Torvolio.PlugIns.SolarPlants.Flat
 {
@@ -1078,7 +1079,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
                 // Recomputed after the counts so the total uses the unit prices currently held in
                 // the cloned parts list.
-                Torvolio.PlugIns.SolarPlants.PartsList.PartsListCreator.CalculatePartsList(this.areaCalc, this.partsList);
+                Torvolio.PlugIns.SolarPlants.PartsList.PartsListCreator.CreatePartsListFromArea(this.areaCalc, this.partsList);
                 this.numPartsListPrice.Value = (double)(this.partsList.PartsList.Sum);
             }
         }
@@ -1101,6 +1102,93 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         void InitControls()
         {
             this.CreateControls();
+        }
+
+        /// <summary>
+        /// Builds the page: for modules, stands and profile metres the count (read only) and the
+        /// unit price, the resulting parts list price and a button that stores the prices as
+        /// defaults.
+        /// </summary>
+        void CreateControls()
+        {
+            this.components = new System.ComponentModel.Container();
+            this.grpQuantity = new GroupBox();
+            this.lblAreaModule = new Label();
+            this.lblAreaStand = new Label();
+            this.lblModulCnt = new Label();
+            this.lblStandCnt = new Label();
+            this.lblLineQuantity = new Label();
+            this.lblPartsListPriceHeading = new Label();
+            this.numModuleCnt = new NumericEditor();
+            this.numStandCnt = new NumericEditor();
+            this.numLineQuantity = new NumericEditor();
+            this.numModulePrice = new NumericEditor();
+            this.numStandPrice = new NumericEditor();
+            this.numLinePrice = new NumericEditor();
+            this.numPartsListPrice = new NumericEditor();
+            this.btnChange = new Button();
+
+            this.grpQuantity.SuspendLayout();
+            this.SuspendLayout();
+
+            SetLabel(this.lblAreaModule, Strings.strAmount, 150, 20);
+            SetLabel(this.lblAreaStand, Strings.strPrice, 270, 20);
+            SetLabel(this.lblModulCnt, Strings.strResultsModules, 10, 48);
+            SetLabel(this.lblStandCnt, Strings.strResultsStands, 10, 78);
+            SetLabel(this.lblLineQuantity, Strings.strResultsProfiles, 10, 108);
+            SetLabel(this.lblPartsListPriceHeading, Strings.strResultsPartsListPrice, 10, 148);
+
+            SetEditor(this.numModuleCnt, NumericValueType.Common, false, 150, 45);
+            SetEditor(this.numStandCnt, NumericValueType.Common, false, 150, 75);
+            SetEditor(this.numLineQuantity, NumericValueType.Length, false, 150, 105);
+            SetEditor(this.numModulePrice, NumericValueType.Currency, true, 270, 45);
+            SetEditor(this.numStandPrice, NumericValueType.Currency, true, 270, 75);
+            SetEditor(this.numLinePrice, NumericValueType.Currency, true, 270, 105);
+            SetEditor(this.numPartsListPrice, NumericValueType.Currency, false, 270, 145);
+            this.numModuleCnt.DecimalPlaces = 0;
+            this.numStandCnt.DecimalPlaces = 0;
+
+            this.btnChange.Text = Strings.strResultsSaveAsDefault;
+            this.btnChange.Location = new Point(10, 180);
+            this.btnChange.Size = new Size(230, 24);
+            this.btnChange.Click += this.OnChangePartsListPricing;
+
+            this.grpQuantity.Text = Strings.strResultsQuantities;
+            this.grpQuantity.Location = new Point(8, 8);
+            this.grpQuantity.Size = new Size(390, 215);
+            this.grpQuantity.Controls.AddRange(new Control[]
+            {
+                this.lblAreaModule, this.lblAreaStand, this.lblModulCnt, this.lblStandCnt, this.lblLineQuantity,
+                this.lblPartsListPriceHeading, this.numModuleCnt, this.numStandCnt, this.numLineQuantity,
+                this.numModulePrice, this.numStandPrice, this.numLinePrice, this.numPartsListPrice, this.btnChange
+            });
+
+            this.Controls.Add(this.grpQuantity);
+            this.Size = new Size(410, 235);
+            this.Text = Strings.strResultsDialog;
+
+            this.grpQuantity.ResumeLayout(false);
+            this.ResumeLayout(false);
+        }
+
+        void SetLabel(Label label, string text, int x, int y)
+        {
+            label.AutoSize = true;
+            label.Text = text;
+            label.Location = new Point(x, y);
+        }
+
+        /// <summary>
+        /// Editable editors report changes to the page, so the prices reach the data.
+        /// </summary>
+        void SetEditor(NumericEditor editor, NumericValueType valueType, bool editable, int x, int y)
+        {
+            editor.ValueType = valueType;
+            editor.Editable = editable;
+            editor.Location = new Point(x, y);
+            editor.Size = new Size(110, 22);
+            if (editable)
+                editor.ValueChanged += this.OnDialogPageChanged;
         }
 
         #endregion

@@ -98,7 +98,7 @@ namespace GridTools
                 ToolConstraintStack.Clear();
                 ToolConstraintStack.Push(new ToolConstraintPlane(referencePlane));
 
-                cursor = new OriginCursors.GridOriginCursor(this, true);
+                cursor = new CursorOreintedOrigin(this, true);
             }
 
             base.OnDataReceived(result);

@@ -42,6 +42,19 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             partsListProps.PartsList.ItemList.CopyValuesFrom(_partsListItems);
         }
 
+        /// <summary>
+        /// After an import or copy the parts list of a solar area is built again from the area
+        /// itself, so it matches the copied grid; other objects keep theirs.
+        /// </summary>
+        internal static void FixAfterImportOrCopy(Torvolio.CyCore.BaseObject baseObject, SolarPlantPartsListProperties partsListProps)
+        {
+            BaseSolarArea area = baseObject as BaseSolarArea;
+            if (area != null && partsListProps != null)
+            {
+                CreatePartsListFromArea(area, partsListProps);
+            }
+        }
+
         internal static void CreatePartsListFromArea(BaseSolarArea solarPlant, SolarPlantPartsListProperties partsListProps)
         {
             // The properties' own list is emptied here. Filling then happens in a fresh list,

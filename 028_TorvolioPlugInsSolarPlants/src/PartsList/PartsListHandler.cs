@@ -399,7 +399,7 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
         if (baseRoofSolarPlantProps != null)
         {
           plantPartsList = (PlantPartsList)baseSolarPlant.PartsListProps.PartsList;
-          baseRoofSolarPlantProps.h();
+          baseRoofSolarPlantProps.CreateProfilePlan();
         }
         plantPartsList.Name = baseSolarPlant.PlantProps.ObjectName;
         plantPartsList.ID = baseSolarPlant.ObjectGuid.ToString();

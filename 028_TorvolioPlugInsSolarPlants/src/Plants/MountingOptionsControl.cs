@@ -174,7 +174,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // The flag is restored before the parts count update, so changes triggered from there
             // are handled normally again.
             ignoreEvents = bIgnoreEventsState;
-            Plant.PartsListHandler.UpdatePartscount(mSolarPlant.Parent as BaseSolarPlant, false);
+            SolarPlants.partsListHandlingControl.PartsListHandler.UpdatePartsList(mSolarPlant.Parent as BaseSolarPlant, false);
 
             numDistanceX.Enabled = true;
             return;
@@ -362,6 +362,17 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
         }
 
         /// <summary>
+        /// Shows the mounting configuration for the roof cladding under the plant.
+        /// </summary>
+        internal void CladdingRoofType(bool trapezCladding)
+        {
+            // The cladding type is already stored in the system settings; the editors are filled
+            // again so they show the mounting configuration for it.
+            if (mSystemProps != null)
+                SetValues();
+        }
+
+        /// <summary>
         /// Sets the mounting type of the mounting system.
         /// </summary>
         internal void SetMountingType(bool bothAxes)
@@ -539,7 +550,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             double dCrossClampPrice = mPartsListProps.CrossClampPrice;
 
             PlantCalculationDialog PlantCalc = new PlantCalculationDialog();
-            PlantCalc.SetPlantProperties(mSolarPlant, mSystemProps, mPartsListProps, isExtension);
+            PlantCalc.UpdateDialog(mSolarPlant, mSystemProps, mPartsListProps, isExtension);
             DialogResult Result = PlantCalc.ShowDialog(this);
             // Any result other than OK, including closing the dialog, restores every price. Other
             // changes the dialog makes are not undone.

@@ -138,7 +138,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
 			// Runs after the prices are loaded so the total below reflects the current counts and
 			// prices.
-			PartsList.PartsListCreator.UpdateAddItems(this.baseProperties, this.profileProperties, this.partsList);
+			PartsList.PartsListCreator.UpdatePartsList(this.baseProperties, this.profileProperties, this.partsList);
 			#endregion update price
 
 			this.numSum.Value = (double)this.partsList.PartsList.Sum;
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
 			// Recalculated after all prices are stored, so the total uses every edited value at
 			// once.
-			PartsList.PartsListCreator.UpdateAddItems(this.baseProperties, this.profileProperties, this.partsList);
+			PartsList.PartsListCreator.UpdatePartsList(this.baseProperties, this.profileProperties, this.partsList);
 			this.numSum.Value = (double)this.partsList.PartsList.Sum;
 
 			this.updating = false;

@@ -196,7 +196,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 			SolarPlantTool parentSolarPlantTool = this.ParentSolarPlantTool;
 
 			if (parentSolarPlantTool != null)
-				parentSolarPlantTool.UpdateSolarPlant(true);
+				parentSolarPlantTool.UpdateSolarModuleChange(true);
 		}
 
 		/// <summary>

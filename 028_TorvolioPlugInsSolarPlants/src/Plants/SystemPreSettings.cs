@@ -48,6 +48,27 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 		}
 
 		/// <summary>
+		/// Takes a clone of the mounting article with this number as the anchor; with no such
+		/// article the anchor stays as it is.
+		/// </summary>
+		internal void SetAnchorArticle(string articleNumber)
+		{
+			MountingArticle article = PartsListHandler.FindAssemblyArticle(articleNumber);
+			if (article != null)
+				anchorArticle = (MountingArticle)article.Clone();
+		}
+
+		/// <summary>
+		/// The anchor article chosen for the system, or null.
+		/// </summary>
+		internal MountingArticle AnchorArticle
+		{
+			get { return anchorArticle; }
+		}
+
+		private MountingArticle anchorArticle;
+
+		/// <summary>
 		/// Copy constructor.
 		/// </summary>
 		public SystemPreSettings(SystemPreSettings source)

@@ -951,6 +951,60 @@ namespace Torvolio.PlugIns.SolarPlants.Resources {
         }
         
         /// <summary>
+        ///   Looks up a localized string similar to Module.
+        /// </summary>
+        internal static string strResultsModules {
+            get {
+                return ResourceManager.GetString("strResultsModules", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Aufständerungen.
+        /// </summary>
+        internal static string strResultsStands {
+            get {
+                return ResourceManager.GetString("strResultsStands", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Profile (lfm).
+        /// </summary>
+        internal static string strResultsProfiles {
+            get {
+                return ResourceManager.GetString("strResultsProfiles", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Preis der Stückliste.
+        /// </summary>
+        internal static string strResultsPartsListPrice {
+            get {
+                return ResourceManager.GetString("strResultsPartsListPrice", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Preise als Vorgabe speichern.
+        /// </summary>
+        internal static string strResultsSaveAsDefault {
+            get {
+                return ResourceManager.GetString("strResultsSaveAsDefault", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Mengen und Preise.
+        /// </summary>
+        internal static string strResultsQuantities {
+            get {
+                return ResourceManager.GetString("strResultsQuantities", resourceCulture);
+            }
+        }
+        
+        /// <summary>
         ///   Looks up a localized string similar to Polyline 2D.
         /// </summary>
         internal static string strStatusToolChoosePoly2D {

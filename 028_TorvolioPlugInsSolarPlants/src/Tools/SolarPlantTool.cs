@@ -326,7 +326,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 
         }
 
-        brsProps.F(plant);
+        brsProps.CalculatePlantDirection(plant);
       }
       UpdateCursor3D();
     }

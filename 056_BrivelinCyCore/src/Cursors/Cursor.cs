@@ -59,6 +59,11 @@ namespace Torvolio.CyCore.Cursors
 
         // helper constants
         private const double ADD_3D = 0.1;
+        // distance a polygon is lifted towards the viewer
+        private const double LIFT_3D = 0.005;
+
+        // the solid shown by DrawSolid3D (a child of visuObject)
+        private ISceneNode solidNode3D = null;
 
         protected int lineWidth = 1;
         protected Color lineColor = Color.Black;
@@ -326,6 +331,124 @@ namespace Torvolio.CyCore.Cursors
                 }
             }
         }
+        /// <summary>
+        /// Draws the polygon like DrawPolygon3D, lifted by a small distance along viewDir (the side
+        /// the viewer looks from) so it is not hidden by the surface it lies on.
+        /// </summary>
+        protected void DrawPolygon3D(Poly3 poly, Vector3 viewDir, Color4 color)
+        {
+            if (poly == null)
+                return;
+
+            Poly3 lifted = new Poly3(poly);
+            if (viewDir != null && viewDir.Length > 1E-09)
+                lifted.Translate(viewDir * (LIFT_3D / viewDir.Length));
+            DrawPolygon3D(lifted, color);
+        }
+
+        /// <summary>
+        /// Shows the solid in the 3D cursor, half transparent in the colour (default red); it
+        /// replaces the solid shown before. A null solid only removes that one.
+        /// </summary>
+        protected void DrawSolid3D(Torvolio.CySolid.Solid solid, Color4 color)
+        {
+            if (visuObject == null)
+                return;
+
+            if (solidNode3D != null)
+            {
+                visuObject.RemoveChild(solidNode3D);
+                SceneManager.DisposeSceneNode(solidNode3D);
+                solidNode3D = null;
+            }
+
+            if (solid == null || !FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCursor3D))
+                return;
+
+            Torvolio.CyVisu.Collections.IMaterialList materials = new Torvolio.CyVisu.Collections.MaterialList(1);
+            IMaterial material = SceneManager.CreateBaseMaterial();
+            material.BaseColor = color ?? _defaultColor;
+            material.Transparency = 0.5;
+            material.TwoSided = true;
+            materials.Add(material);
+
+            solidNode3D = solid.VisualizationObject(materials);
+            if (solidNode3D != null)
+                visuObject.AddChild(solidNode3D);
+        }
+
+        /// <summary>
+        /// Adds one line from p1 to p2 to the 3D cursor (width 1, not endless, not on top). A null
+        /// color uses the line's default colour.
+        /// </summary>
+        protected void DrawLine3D(Vector3 p1, Vector3 p2, Color4 color)
+        {
+            DrawLine3D(p1, p2, color, false, false, false, 1);
+        }
+
+        /// <summary>
+        /// Adds one line from p1 to p2 to the 3D cursor; with bothSides the line is also added from
+        /// p2 to p1.
+        /// </summary>
+        protected void DrawLine3D(Vector3 p1, Vector3 p2, Color4 color, bool endless, bool stayOnTop, bool bothSides, float width)
+        {
+            if (visuObject == null || p1 == null || p2 == null)
+                return;
+
+            if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCursor3D))
+                return;
+
+            AddLine3D(p1, p2, color, endless, stayOnTop, width);
+            if (bothSides)
+                AddLine3D(p2, p1, color, endless, stayOnTop, width);
+        }
+
+        private void AddLine3D(Vector3 p1, Vector3 p2, Color4 color, bool endless, bool stayOnTop, float width)
+        {
+            ColoredLine3 ls = new ColoredLine3();
+            if (color != null)
+                ls.Color = color;
+            ls.Line.p1.CopyValuesFrom(p1);
+            ls.Line.p2.CopyValuesFrom(p2);
+            ls.Endless = endless;
+            ls.StayOnTop = stayOnTop;
+            ls.Width = width;
+            ls.ParentNode = visuObject;
+            visuObject.Lines3D.Add(ls);
+        }
+
+        /// <summary>
+        /// The three lines of an arrow along the line: the line itself and the two strokes of the
+        /// head at p2, a fifth of the line long, at 30 degrees to it in the plane with the given
+        /// normal.
+        /// </summary>
+        protected Line3List CreateArrowLines(Line3 line, Vector3 normal)
+        {
+            Line3List lines = new Line3List(3);
+            if (line == null)
+                return lines;
+
+            lines.Add(new Line3(line));
+
+            Vector3 back = line.p1 - line.p2;
+            double length = back.Length;
+            if (length < 1E-09 || normal == null)
+                return lines;
+
+            back *= 1.0 / length;
+            Vector3 side = back.CrossProduct(normal);
+            if (side.Length < 1E-09)
+                return lines;
+            side *= 1.0 / side.Length;
+
+            double head = length / 5.0;
+            double along = head * Math.Cos(Math.PI / 6.0);
+            double across = head * Math.Sin(Math.PI / 6.0);
+            lines.Add(new Line3(line.p2, line.p2 + back * along + side * across));
+            lines.Add(new Line3(line.p2, line.p2 + back * along - side * across));
+            return lines;
+        }
+
         /// <summary>
         /// Adds the twelve edges of the bounds' box (drawn only with DrawCursor3D, like the
         /// polygon). Null or empty bounds add nothing.

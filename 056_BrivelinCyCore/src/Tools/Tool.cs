@@ -91,6 +91,8 @@ namespace Torvolio.CyCore.Tools
 		protected Vector3List toggleOffsets = new Vector3List();
 		protected int toggleIndex;
 		protected bool restrictToWorkingPlane = true;
+		/// <summary>Height above the working plane at which a 2D view's points are taken (e.g. a ceiling tool's story height).</summary>
+		protected double workingPlaneOffset;
 		protected bool restrictToStartViewMap;
 		protected Vector3 externalOffset; // this is the last offset defined by a MultiSelectTool, that has to
 		// be added to the snapped cursor position
@@ -1846,7 +1848,7 @@ namespace Torvolio.CyCore.Tools
 				{
 					// In a 2D view the unprojected point is forced onto the working plane's z; 3D
 					// views keep the z from DCtoWC.
-					currentPoint.z = foil.WorkingPlane.PlanePoint.z;
+					currentPoint.z = foil.WorkingPlane.PlanePoint.z + workingPlaneOffset;
 				}
 			}
 		}

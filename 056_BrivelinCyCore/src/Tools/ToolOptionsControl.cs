@@ -12,6 +12,7 @@ namespace Torvolio.CyCore.Tools
 		private readonly Tool parentTool;
 		private readonly bool permanent;
 		private bool modal;
+		protected bool focusMe = true;
 
 		public ToolOptionsControl()
 			: this(null, false)
@@ -56,7 +57,17 @@ namespace Torvolio.CyCore.Tools
 		/// </summary>
 		public virtual void SetFocus()
 		{
-			this.Focus();
+			if (this.focusMe)
+				this.Focus();
+		}
+
+		/// <summary>
+		/// False keeps the focus in the view when the control is shown, so typing goes on to the tool.
+		/// </summary>
+		public bool FocusMe
+		{
+			get { return this.focusMe; }
+			set { this.focusMe = value; }
 		}
 
 		/// <summary>

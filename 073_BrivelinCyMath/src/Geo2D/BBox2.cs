@@ -64,6 +64,37 @@ namespace Torvolio.CyMath.Geo2D
 
     #endregion // CONSTRUCTORS
 
+    [Flags]
+    public enum UserValidationFlags
+    {
+      None = 0x0,
+      AllowUserCorrectionOnlyMinMax = 0x1,
+    }
+
+    /// <summary>
+    /// False (and the user told, if asked) for an empty box or one without width or height; with
+    /// AllowUserCorrectionOnlyMinMax, swapped minimum and maximum coordinates are put in order first.
+    /// </summary>
+    public bool UserValidation(UserValidationFlags flags, bool showUserMessage)
+    {
+      if ((flags & UserValidationFlags.AllowUserCorrectionOnlyMinMax) != 0)
+      {
+        if (min.x > max.x) { double x = min.x; min.x = max.x; max.x = x; }
+        if (min.y > max.y) { double y = min.y; min.y = max.y; max.y = y; }
+      }
+      if (IsEmpty || Util.NearZero(Width) || Util.NearZero(Height))
+      {
+        if (showUserMessage)
+        {
+          System.Windows.Forms.MessageBox.Show(null, ResourceHelper.GetString("UserMessage.ZeroPolyPointsDetected"),
+            ResourceHelper.GetString("UserMessage.TimeOut"), System.Windows.Forms.MessageBoxButtons.OK,
+            System.Windows.Forms.MessageBoxIcon.Hand);
+        }
+        return false;
+      }
+      return true;
+    }
+
     #region PROPERTIES
 
     /// <summary>

@@ -219,6 +219,25 @@ namespace Torvolio.CyMath.Geo3D
     }
 
     /// <summary>
+    /// Transforms the box by the matrix; the box becomes the axis aligned box of its eight
+    /// transformed corners. An empty box stays empty.
+    /// </summary>
+    public void Transform(Matrix4 matrix)
+    {
+      if (min.x > max.x || min.y > max.y || min.z > max.z)
+        return;
+      Vector3[] corners = new Vector3[8];
+      for (int i = 0; i < 8; i++)
+      {
+        corners[i] = new Vector3((i & 1) == 0 ? min.x : max.x, (i & 2) == 0 ? min.y : max.y, (i & 4) == 0 ? min.z : max.z);
+        corners[i].Transform(matrix);
+      }
+      Reset();
+      foreach (Vector3 corner in corners)
+        AddPoint(corner);
+    }
+
+    /// <summary>
     /// Free user data; not copied and not serialized.
     /// </summary>
     public object Tag { get; set; }

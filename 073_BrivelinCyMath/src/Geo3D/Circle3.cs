@@ -31,6 +31,32 @@ namespace Torvolio.CyMath.Geo3D
       }
     }
 
+    [Flags]
+    public enum UserValidationFlags
+    {
+      None = 0x0,
+      VALIDATION_NORMAL_RADIUS = 0x1,
+    }
+
+    /// <summary>
+    /// With VALIDATION_NORMAL_RADIUS: false (and the user told, if asked) when the circle has no radius or no normal.
+    /// </summary>
+    public bool UserValidation(UserValidationFlags flags, bool showUserMessage)
+    {
+      if ((flags & UserValidationFlags.VALIDATION_NORMAL_RADIUS) != 0
+          && (Util.NearZero(Radius) || Normal == null || Util.NearZero(Normal.Length)))
+      {
+        if (showUserMessage)
+        {
+          System.Windows.Forms.MessageBox.Show(null, Torvolio.PrilaZo.ResourceHelper.GetString("UserMessage.ZeroPolyPointsDetected"),
+            Torvolio.PrilaZo.ResourceHelper.GetString("UserMessage.TimeOut"), System.Windows.Forms.MessageBoxButtons.OK,
+            System.Windows.Forms.MessageBoxIcon.Hand);
+        }
+        return false;
+      }
+      return true;
+    }
+
     public override object Clone()
     {
       return new Circle3(this);

@@ -24,6 +24,9 @@ namespace Torvolio.CyMath.Geo3D
 			Coplanar          = 0x2,
 			SelfIntersecting  = 0x4,
 			RemoveDuplicates  = 0x8,
+			// the user may correct the polygon, or only its extents, instead of having it rejected
+			AllowUserCorrection = 0x10,
+			AllowUserCorrectionOnlyMinMax = 0x20,
 		}
 
 		/// <summary>

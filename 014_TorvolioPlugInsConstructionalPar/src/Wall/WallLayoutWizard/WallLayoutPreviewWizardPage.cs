@@ -50,6 +50,23 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             UpdatePreview();
         }
 
+        /// <summary>
+        /// Shows the section of the layout of the wall type being edited: its layers as stacked
+        /// rectangles, stretched to the view's width-to-height ratio so the section fills it.
+        /// </summary>
+        private void UpdatePreview()
+        {
+            view2DControl.ClearView();
+            WallLayoutData data = Data as WallLayoutData;
+            if (data == null || data.CurrentIndex < 0 || data.CurrentIndex >= data.WallLayoutTypes.Count)
+                return;
+            var layoutProps = data.WallLayoutTypes[data.CurrentIndex].LayoutProps;
+            if (layoutProps == null)
+                return;
+            double ratio = (double)view2DControl.Width / Math.Max(1, view2DControl.Height);
+            view2DControl.Add(layoutProps.GetPreviewV2DObjects(ratio, false), true, false);
+        }
+
         private void EventKeyDown(object sender, KeyEventArgs e)
         {
             _sourceViewMap?.OnKeyDown(sender, e);

@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         public override void OnPageActivated(CyWizard sender, CyWizardPageSelectionCancelEventArgs cea)
         {
             var wizardPage = (WallTransferLayoutWizardPage)ParentWizard.WizardPages[0];
-            _layout = wizardPage.Layout;
+            _layout = wizardPage.wallLayoutData;
 
             CreateLayoutList();
 

@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 		public SolarModulRowElement(Document doc, SolarModulRowProperties props) : base(doc)
 		{
 			if (props != null) objectProps.Add(props);
-			this.objectFlags |= ObjectFlags.InTree;
+			this.ObjectFlags |= BaseObjectFlags.InTree;
 		}
 
 		public SolarModulRowElement(SolarModulRowElement source) : base(source)
@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 		public SolarModulRowElement(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
 			// Streams saved without flags are still shown in the tree.
-			if (this.objectFlags == 0) this.objectFlags |= ObjectFlags.InTree;
+			if (this.ObjectFlags == 0) this.ObjectFlags |= BaseObjectFlags.InTree;
 		}
 
 		public override void FinalizeUpdate(bool initializeResult)
@@ -555,7 +555,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 
 							double angle = 0.0, stretch_factor = 0.0;
 
-							if (SolarPlants.GetTextProperties(g, areaProps.Font, areaProps.TextData, str1, ref angle, ref stretch_factor))
+							if (SolarPlants.RetrieveTextBox(g, areaProps.Font, areaProps.TextData, str1, ref angle, ref stretch_factor))
 							{
 								Vector3 pos1 = new Vector3(areaProps.Grid.GetGridFieldTextPos(i, j, true));
 								pos1.Transform(areaProps.Grid.LocalToWorldTransformation);
@@ -574,7 +574,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 
 							double angle2 = 0.0, stretch_factor2 = 0.0;
 
-							if (SolarPlants.GetTextProperties(g, areaProps.Font, areaProps.TextData, str2, ref angle2, ref stretch_factor2))
+							if (SolarPlants.RetrieveTextBox(g, areaProps.Font, areaProps.TextData, str2, ref angle2, ref stretch_factor2))
 							{
 								Vector3 pos2 = new Vector3(gridFlex.GetGridFieldTextPos(i, j, false));
 								pos2.Transform(areaProps.Grid.LocalToWorldTransformation);

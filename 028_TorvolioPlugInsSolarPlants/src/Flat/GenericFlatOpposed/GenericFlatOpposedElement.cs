@@ -34,6 +34,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
     internal static V2DObjectList moduleOutline2D;
     internal static string moduleCacheName = "";
     internal static string profileCacheName = "";
+    /// <summary>World matrix of the module last loaded into moduleCacheName.</summary>
+    internal static Matrix4 m_objectMatrix;
     #region constructors
     /// <summary> Konstruktor </summary> 
     /// <param name="doc"> Dokument </param>

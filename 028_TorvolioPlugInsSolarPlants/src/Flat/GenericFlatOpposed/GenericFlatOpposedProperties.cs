@@ -956,14 +956,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             // standFile
             try
             {
-                string standfile = Path.Combine(SolarPlants.PathToObjectsData, SolarPlants.StandsFolder);
+                string standfile = Path.Combine(SolarPlants.PlugInDataPath, SolarPlants.StandsFolder);
                 standfile        = Path.Combine(standfile, m_standFile);
 
                 // The loaded file path is kept in a static on the element type. A stand is
                 // reloaded only when a different file resolves or this instance has none.
                 // Instances that share the same file skip loading, so their m_nodeStand can stay
                 // null.
-                if (string.Compare(GenericFlatOpposedElement.m_standFile, standfile, StringComparison.OrdinalIgnoreCase) != 0 || m_nodeStand == null)
+                if (string.Compare(GenericFlatOpposedElement.profileCacheName, standfile, StringComparison.OrdinalIgnoreCase) != 0 || m_nodeStand == null)
                 {
                     if (File.Exists(standfile))
                     {
@@ -973,7 +973,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                             SceneManager.DisposeSceneNode(m_nodeStand);
                         m_nodeStand            = SceneManager.LoadSceneNode(standfile);
                         m_nodeStand.HardCenterObject();
-                        GenericFlatOpposedElement.m_standFile = standfile;
+                        GenericFlatOpposedElement.profileCacheName = standfile;
                     }//? (exist file)
                 }//? (not null)
             }
@@ -982,7 +982,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 // If stand loading throws, the stand file name becomes null. Combining a null name
                 // on a later run throws again and lands here.
                 m_standFile			= null;
-                GenericFlatOpposedElement.m_standFile = "";
+                GenericFlatOpposedElement.profileCacheName = "";
             }
 
             #endregion
@@ -1002,7 +1002,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 // This is the same caching rule as the stand, keyed on the static module file. The
                 // object matrix is also stored statically, so every element shares the last loaded
                 // module's matrix.
-                if (string.Compare(GenericFlatOpposedElement.m_moduleFile, strModul, StringComparison.OrdinalIgnoreCase) != 0 || m_solarModul1 == null)
+                if (string.Compare(GenericFlatOpposedElement.moduleCacheName, strModul, StringComparison.OrdinalIgnoreCase) != 0 || m_solarModul1 == null)
                 {
                     if (File.Exists(strModul))
                     {
@@ -1011,7 +1011,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                         m_solarModul1      = SceneManager.LoadSceneNode(strModul);
                         m_solarModul1.HardCenterObject();
                         GenericFlatOpposedElement.m_objectMatrix	= SolarPlants.GetObjectMatrix(m_solarModul1);
-                        GenericFlatOpposedElement.m_moduleFile      = strModul;
+                        GenericFlatOpposedElement.moduleCacheName      = strModul;
                     }//? (exist file)
                 }//? (not null)
 
@@ -1028,7 +1028,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 		                  m_solarModul1      = SceneManager.LoadSceneNode(strModul);
 		                  m_solarModul1.HardCenterObject();
 		                  GenericFlatOpposedElement.m_objectMatrix	= SolarPlants.GetObjectMatrix(m_solarModul1);
-		                  GenericFlatOpposedElement.m_moduleFile      = strModul;
+		                  GenericFlatOpposedElement.moduleCacheName      = strModul;
 		                  extends = m_solarModul1.GetWorldExtends();
 	                      }
 	                      // width, height and depth come from the centred module's world extents.
@@ -1086,7 +1086,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 					// static cache. The next readSetup then compares against an empty string and
 					// reloads.
 					m_standFile			= null;
-					GenericFlatOpposedElement.m_standFile = "";
+					GenericFlatOpposedElement.profileCacheName = "";
 				}
             
 			}

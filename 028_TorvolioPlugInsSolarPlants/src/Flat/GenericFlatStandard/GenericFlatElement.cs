@@ -41,6 +41,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
         internal static string cachedText2 = "";
 
+        /// <summary>Number of drawable nodes of the module last loaded into cachedText2.</summary>
+        internal static int SolarModuleFileRenderCount;
+
         /// <summary>
         /// Creates instance of GenericFlatElement.
         /// </summary>

@@ -556,7 +556,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 // The high stand height is taken at the axis end, offset by the profile depth and
                 // reduced by the profile height.
                 Vector2 b = axis.CreateCollinearPoint(ProfileWidthH / 2);
-                Vector2 t = axis.p2 + ProfileDepthH;
+                Vector2 t = axis.p2 + new Vector2(ProfileDepthH, ProfileDepthH);
 
                 _standHeight1 = b.y;
                 _standHeight2 = Util.Abs(t.y - _profileHeightH);
@@ -681,11 +681,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 }
                 try
                 {
-                    string modelPath = Path.Combine(SolarPlants.SUBDIR_SolarPlants, SolarPlants.SUBDIR_SolarData);
+                    string modelPath = Path.Combine(SolarPlants.PlugInDataPath, SolarPlants.StandsFolder);
                     modelPath = Path.Combine(modelPath, _standFile);
 
                     // Es ist jetz ueber alle Elementer also immer gleiche Szenenleute ... nicht Effizient
-                    if (String.Compare(GenericFlatElement.ModuleStandFile, modelPath,
+                    if (String.Compare(GenericFlatElement.cachedText1, modelPath,
                                        StringComparison.OrdinalIgnoreCase) != 0 || _nodeStand == null)
                     {
                         if (File.Exists(modelPath))
@@ -700,20 +700,20 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                             // current when it is centered.
                             _nodeStand.GetWorldExtends();
                             _nodeStand.HardCenterObject();
-                            GenericFlatElement.ModuleStandFile = modelPath;
+                            GenericFlatElement.cachedText1 = modelPath;
                         }
                     }
                 }
                 catch
                 {
                     _standFile = null;
-                    GenericFlatElement.ModuleStandFile = "";
+                    GenericFlatElement.cachedText1 = "";
                 }
 
                 try
                 {
                     string modelPath = ObjectFile;
-                    if (String.Compare(GenericFlatElement.SolarModuleFile, modelPath, StringComparison.OrdinalIgnoreCase) !=
+                    if (String.Compare(GenericFlatElement.cachedText2, modelPath, StringComparison.OrdinalIgnoreCase) !=
                         0 || _solarModule == null)
                     {
                         if (File.Exists(modelPath))
@@ -726,7 +726,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
                             GenericFlatElement.SolarModuleFileRenderCount = SolarPlants.GetRenderableObjects2(_solarModule);
 
-                            GenericFlatElement.SolarModuleFile = modelPath;
+                            GenericFlatElement.cachedText2 = modelPath;
                         }
                     }
 
@@ -746,7 +746,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
                                 GenericFlatElement.SolarModuleFileRenderCount = SolarPlants.GetRenderableObjects2(_solarModule);
 
-                                GenericFlatElement.SolarModuleFile = modelPath;
+                                GenericFlatElement.cachedText2 = modelPath;
 
                                 extend = _solarModule.GetWorldExtends();
                             }
@@ -818,7 +818,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                 catch
                 {
                     _standFile = null;
-                    GenericFlatElement.ModuleStandFile = "";
+                    GenericFlatElement.cachedText1 = "";
                 }
             }
             catch (Exception ex)

@@ -47,6 +47,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         /// </summary>
         internal static double DefaultFieldSizeY = 2.861;
 
+        /// <summary>
+        /// The default width of a field (its short side, the grid's X step) in metres; trays are
+        /// laid in steps of it.
+        /// </summary>
+        internal static double GridLengthX_M = 1.12;
+
         #region CumulativeMembers...
 
         protected SolarAreaProperties parent;
@@ -1920,6 +1926,30 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         }
 
         /// <summary>
+        /// Attaches the grid to the given area (a copied grid still points at the original one).
+        /// </summary>
+        internal virtual void SetArea(BaseSolarArea area)
+        {
+            SetParent(area.Props);
+        }
+
+        /// <summary>
+        /// The area's plant properties were replaced or read again: the grid is attached to them.
+        /// </summary>
+        internal virtual void PlantTypeChanged(SolarAreaProperties props)
+        {
+            SetParent(props);
+        }
+
+        /// <summary>
+        /// Builds the module layout of the grid for the given area again; a plain grid keeps no
+        /// module layout.
+        /// </summary>
+        internal virtual void CreateModuleLayoutCache(BaseSolarArea area)
+        {
+        }
+
+        /// <summary>
         /// This copies only the overlapping index range, so grids of different sizes can be
         /// combined without going out of range. With noGridDataCopy, fields, nodes and axes are
         /// left alone, and only parent, transforms, contour and derived offsets are copied.
@@ -2676,7 +2706,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
                 return false;
 
 
-            return poly.IsIntersecting(line);
+            Line2List inside = poly.CreateClippedLines(line, true);
+            return inside != null && inside.Count > 0;
 
         }
 

@@ -271,6 +271,20 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             fieldSizeY = sizeY;
         }
 
+        internal override void SetArea(BaseSolarArea area)
+        {
+            base.SetArea(area);
+            parentArea = area;
+        }
+
+        /// <summary>
+        /// The module rows are laid out for the area's plant properties (field size) again.
+        /// </summary>
+        internal override void CreateModuleLayoutCache(BaseSolarArea area)
+        {
+            RebuildParent(area);
+        }
+
         internal virtual void RebuildParent(object parent)
         {
             // A parent that is not a BaseSolarArea leaves parentArea null, and the field size

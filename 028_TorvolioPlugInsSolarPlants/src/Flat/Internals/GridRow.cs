@@ -30,6 +30,15 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
 
         private Line3[] axisCoords;
 
+        /// <summary>
+        /// The front and back edge lines of the row's modules (newer generic flat layout).
+        /// </summary>
+        internal Line3[] EdgeAxisCoords
+        {
+            get;
+            set;
+        }
+
         internal Vector2[] StandCoords
         {
             get
@@ -87,6 +96,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
 
             if (srcRow.standCoords != null)
                 standCoords = srcRow.standCoords.Clone() as Vector2[];
+
+            EdgeAxisCoords = srcRow.EdgeAxisCoords?.Clone() as Line3[];
 
             sillLines = new Line3[srcRow.sillLines.Length];
 

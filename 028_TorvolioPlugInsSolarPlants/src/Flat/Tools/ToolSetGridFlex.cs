@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
                     // Only gi and gj load defaults. Any other path leaves the properties as they
                     // are but still stores the path as ModuleType.
-                    if (SolarPlants.CurrentFlatSystemPath == SolarPlants.gi)
+                    if (SolarPlants.CurrentFlatSystemPath == SolarPlants.SetCustomViewArgument)
                     {
                         // Uses the stored default from list 0, or a new instance when none is
                         // stored.
@@ -58,19 +58,19 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                             as GenericFlatProperties
                             ?? new GenericFlatProperties(typeof(BaseSolarArea), 0);
 
-                        referenceArea.SetProperties(props);
+                        referenceArea.AddPlantPropsToRows(props);
 
                         var props2 = 
                             Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList
-                                (typeof(BaseSolarArea), SolarPlants.fy)
+                                (typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex)
                                 .GetTypedObject(typeof(SolarModulRowProperties))
                             as SolarModulRowProperties
-                            ?? new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.fy);
+                            ?? new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex);
 
                         // A fresh copy is added instead of the stored default, so changes made on
                         // the area do not reach the shared default object.
                         SolarModulRowProperties cloned = 
-                            new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.fy);
+                            new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex);
                         cloned.CopyValuesFrom(props2);
                         cloned.UseCommonRowDistance = true;
 
@@ -80,24 +80,24 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
                         referenceArea.Props.EnableBoxCommon = false;
                     }
-                    else if (SolarPlants.CurrentFlatSystemPath == SolarPlants.gj)
+                    else if (SolarPlants.CurrentFlatSystemPath == SolarPlants.SetCustomViewArgumentOpposed)
                     {
                         var props10 = 
                             propList.GetTypedObject(typeof(GenericFlatOpposedProperties)) 
                             as GenericFlatOpposedProperties
                             ?? new GenericFlatOpposedProperties(typeof(BaseSolarArea), 0);
 
-                        referenceArea.SetProperties(props10);
+                        referenceArea.AddPlantPropsToRows(props10);
 
                         var props20 = 
                             Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList
-                                (typeof(BaseSolarArea), SolarPlants.fy)
+                                (typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex)
                                 .GetTypedObject(typeof(SolarModulRowProperties))
                             as SolarModulRowProperties
-                            ?? new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.fy);
+                            ?? new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex);
 
                         SolarModulRowProperties cloned =
-                                new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.fy);
+                                new SolarModulRowProperties(typeof(BaseSolarArea), SolarPlants.RowPropertiesIndex);
                         cloned.CopyValuesFrom(props20);
                         // The opposed variant always starts with 0.05, whatever the stored default
                         // says.

@@ -81,7 +81,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
 	public enum eNcBeamTypes
 	{
 		FreeTimber,
-		RoofBattens
+		RoofBattens,
+		/// <summary>
+		/// Any other NC beam (e.g. the coupling purlins of a solar plant).
+		/// </summary>
+		generic
 	}
 
 	/// <summary>

@@ -86,7 +86,9 @@ namespace Torvolio.CyGUI.Controls
 		Power,
 		PeakPower,
 		Currency,
-		Energy
+		Energy,
+		/// <summary>Specific yield: energy per installed peak power (kWh/kWp).</summary>
+		KWhPerKWp
 	}
 
 	internal enum ShellItemType

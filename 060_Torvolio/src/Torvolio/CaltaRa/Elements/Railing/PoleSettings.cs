@@ -10,6 +10,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
 	{
 		WithPoles = 1 << 0,
 		AtBeginning = 1 << 1,
-		AtEnd = 1 << 2
+		AtEnd = 1 << 2,
+		// poles set diagonally (the railing tool then reads the pole's depth as the railing's thickness)
+		Diagonal = 1 << 3
 	}
 }
