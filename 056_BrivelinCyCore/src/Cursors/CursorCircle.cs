@@ -1,6 +1,5 @@
 namespace Torvolio.CyCore.Cursors
 {
-	using System.Drawing;
 	using Torvolio.CyMath;
 	using Torvolio.CyMath.Geo3D;
 	using Torvolio.CyCore.Tools;
@@ -10,7 +9,7 @@ namespace Torvolio.CyCore.Cursors
 	/// (centre and radius, centre and diameter, or through three points), in the plane of the
 	/// points; the cross wire only while no point is taken.
 	/// </summary>
-	public class CursorCircle : Cursor
+	public class CursorCircle : CursorPolygon
 	{
 		private const int Segments = 72;
 
@@ -23,7 +22,7 @@ namespace Torvolio.CyCore.Cursors
 		/// The circle as a closed polygon; null without a circle tool or points, or when the
 		/// points give no circle.
 		/// </summary>
-		protected Poly3 GetCursorCircle(Vector3 point)
+		protected override Poly3 GetCursorPoly(Vector3 point)
 		{
 			ToolCircle circleTool = this.tool as ToolCircle;
 			if (circleTool == null || circleTool.Points.Count == 0)
@@ -66,35 +65,6 @@ namespace Torvolio.CyCore.Cursors
 			}
 			circle.Closed = true;
 			return circle;
-		}
-
-		public override void Draw(Graphics graphics, IViewMapGeo viewMap, Vector3 point)
-		{
-			this.Lines3D.Clear();
-			Poly3 circle = this.GetCursorCircle(point);
-			if (circle != null)
-			{
-				this.Lines3DAddPoly(circle);
-				// the lines are in world coordinates: drawn with zero offset
-				this.DrawLines3D(graphics, viewMap, new Vector3());
-			}
-		}
-
-		public override void Draw3D(IViewMapGeo viewMap, Vector3 point)
-		{
-			ViewMap3D viewMap3D = viewMap as ViewMap3D;
-			if (viewMap3D == null || this.visuObject == null)
-			{
-				return;
-			}
-			this.visuObject.Lines3D.Clear();
-			this.DrawCrosswire3D(point, null);
-			Poly3 circle = this.GetCursorCircle(point);
-			if (circle != null)
-			{
-				this.DrawPolygon3D(circle, null);
-			}
-			viewMap3D.AddVisuObject(this.visuObject);
 		}
 	}
 }

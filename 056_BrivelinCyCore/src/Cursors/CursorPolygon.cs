@@ -37,7 +37,7 @@ namespace Torvolio.CyCore.Cursors
 		/// The tool's points and the current point as one polyline; null without a polygon tool or
 		/// points.
 		/// </summary>
-		protected Poly3 GetCursorPoly(Vector3 point)
+		protected virtual Poly3 GetCursorPoly(Vector3 point)
 		{
 			ToolPolygon polyTool = this.tool as ToolPolygon;
 			if (polyTool == null || polyTool.Poly.PointCount == 0)
