@@ -2005,9 +2005,9 @@ namespace Torvolio.ZenlaFen
                                 // changed, and then it is put back. The new priority is therefore
                                 // only set while the object is outside the view manager. This
                                 // holds for all four priority cases.
-                                document.ViewManRemove(tmp as BaseObject, true);
+                                document.ViewManRemove(tmp as BaseObject);
                                 tmp.DrawingPriority = 20;
-                                document.ViewManInsert(tmp as BaseObject, true);
+                                document.ViewManInsert(tmp as BaseObject);
                             }
                         }
                     }
@@ -2023,9 +2023,9 @@ namespace Torvolio.ZenlaFen
                         {
                             foreach (var tmp in selOb)
                             {
-                                document.ViewManRemove(tmp as BaseObject, true);
+                                document.ViewManRemove(tmp as BaseObject);
                                 tmp.DrawingPriority = 0;
-                                document.ViewManInsert(tmp as BaseObject, true);
+                                document.ViewManInsert(tmp as BaseObject);
                             }
                         }
                     }
@@ -2042,9 +2042,9 @@ namespace Torvolio.ZenlaFen
                         {
                             foreach (var tmp in selOb)
                             {
-                                document.ViewManRemove(tmp as BaseObject, true);
+                                document.ViewManRemove(tmp as BaseObject);
                                 tmp.DrawingPriority += 1;
-                                document.ViewManInsert(tmp as BaseObject, true);
+                                document.ViewManInsert(tmp as BaseObject);
                             }
                         }
                     }
@@ -2060,9 +2060,9 @@ namespace Torvolio.ZenlaFen
                         {
                             foreach (var tmp in selOb)
                             {
-                                document.ViewManRemove(tmp as BaseObject, true);
+                                document.ViewManRemove(tmp as BaseObject);
                                 tmp.DrawingPriority -= 1;
-                                document.ViewManInsert(tmp as BaseObject, true);
+                                document.ViewManInsert(tmp as BaseObject);
                             }
                         }
                     }

@@ -1,5 +1,3 @@
-using System.Globalization;
-
 namespace Brivelin.PlugIns.PsiTherm
 {
 	/// <summary>
@@ -11,7 +9,7 @@ namespace Brivelin.PlugIns.PsiTherm
 	{
 		internal static string d(int id)
 		{
-			return "#" + id.ToString(CultureInfo.InvariantCulture);
+			return A.ZT.L(id);
 		}
 	}
 }

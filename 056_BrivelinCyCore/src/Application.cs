@@ -663,7 +663,7 @@ namespace Torvolio.CyCore
 			HtmlHelpEventHandler handler = HtmlHelpRequest;
 			if (handler != null && !string.IsNullOrEmpty(id))
 			{
-				handler(new HtmlHelpEventHandlerArgs(id, contextHelp));
+				handler(new HtmlHelpEventHandlerArgs(id));
 			}
 		}
 

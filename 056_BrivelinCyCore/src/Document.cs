@@ -279,7 +279,7 @@ namespace Torvolio.CyCore
 
 		/// <summary>
 		/// Raised when the user asks to copy the active foil to another foil (the document viewer
-		/// runs the copy); see <see cref="RequestCopyToFoil"/>.
+		/// runs the copy).
 		/// </summary>
 		[field: NonSerialized]
 		public event EventHandler CopyToFoil;
@@ -289,15 +289,6 @@ namespace Torvolio.CyCore
 		/// </summary>
 		[field: NonSerialized]
 		public event EventHandler<ReroutePropertiesDialogEventArgs> ReroutePropertiesDialog;
-
-		public void RequestCopyToFoil()
-			{
-			EventHandler handler = this.CopyToFoil;
-			if (handler != null)
-				{
-				handler(this, EventArgs.Empty);
-				}
-			}
 
 		/// <summary>
 		/// Moves the objects into another foil of the document: each is taken out of its foil and

@@ -9,25 +9,15 @@ namespace Torvolio.CyCore
 	public class HtmlHelpEventHandlerArgs : EventArgs
 	{
 		private readonly string id;
-		private readonly bool contextHelp;
 
-		public HtmlHelpEventHandlerArgs(string id, bool contextHelp)
+		public HtmlHelpEventHandlerArgs(string id)
 		{
 			this.id = id;
-			this.contextHelp = contextHelp;
 		}
 
 		public string Id
 		{
 			get { return this.id; }
-		}
-
-		/// <summary>
-		/// True when the request comes from a command as it starts (a button, a tool).
-		/// </summary>
-		public bool ContextHelp
-		{
-			get { return this.contextHelp; }
 		}
 	}
 }

@@ -15,10 +15,6 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         private Button btnOk;
         private bool settingAngle;
 
-        public ToolRotateOptionsControl() : this(null)
-        {
-        }
-
         public ToolRotateOptionsControl(Tool parentTool) : base(parentTool)
         {
             InitializeComponent();

@@ -27,10 +27,9 @@ namespace Torvolio.CyCore.Export
         protected object genericExportList;
 
         /// <param name="oldVersion">True: the report templates are of the older version (every
-        /// caller in the program passes false); kept in <see cref="OldVersion"/>.</param>
+        /// caller in the program passes false).</param>
         public ReportWriter(ReportData reportProps, bool oldVersion = false)
         {
-            this.OldVersion = oldVersion;
             this.reportData = reportProps;
             // Back-link that lets the settings control find this writer and run the designer.
             reportProps.Parent = this;
@@ -317,11 +316,6 @@ namespace Torvolio.CyCore.Export
             set { this.exportTable = value; }
             get { return this.exportTable; }
         }
-
-        /// <summary>
-        /// True when the writer was made for report templates of the older version.
-        /// </summary>
-        public bool OldVersion { get; }
 
         public virtual ReportData Props
         {

@@ -25,11 +25,6 @@ namespace Torvolio.CyCore.Graphics2D
 			this.objectProps.Add((BaseArrowProperties)properties.Clone());
 		}
 
-		public BaseArrowProperties ArrowProps
-		{
-			get { return this.objectProps.GetTypedObject(typeof(BaseArrowProperties)) as BaseArrowProperties; }
-		}
-
 		public BaseArrow(BaseArrow source)
 			: base(source)
 		{

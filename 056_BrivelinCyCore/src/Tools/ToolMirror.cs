@@ -62,16 +62,6 @@ namespace Torvolio.CyCore.Tools
 			get { return this.GetNormal(this.axisStart, this.axisEnd); }
 		}
 
-		public bool AtAxis
-		{
-			get { return this.atAxis; }
-		}
-
-		public bool CreateCopy
-		{
-			get { return this.createCopy; }
-		}
-
 		/// <summary>
 		/// The mirror with the current point as the axis end (the cursor's preview); no change
 		/// before the first point.

@@ -17,28 +17,10 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 	/// </summary>
 	public class ExtendPsiDetailCursor : CursorStandard
 	{
-		private readonly Vector3 basePoint;
-		private readonly double folderHeight;
-
 		public ExtendPsiDetailCursor(Tool tool, Vector3 basePoint, double folderHeight)
 			: base(tool, CursorType.RubberLine)
 		{
-			this.basePoint = new Vector3(basePoint);
-			this.folderHeight = folderHeight;
 			cursorCrossWireAlways = true;
-		}
-
-		/// <summary>
-		/// The point the offset is measured from.
-		/// </summary>
-		public Vector3 BasePoint
-		{
-			get { return basePoint; }
-		}
-
-		public double FolderHeight
-		{
-			get { return folderHeight; }
 		}
 
 		public override void Draw(Graphics graphics, IViewMapGeo viewMap, Vector3 point)
