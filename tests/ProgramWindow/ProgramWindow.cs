@@ -1,0 +1,170 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Runtime.ExceptionServices;
+using System.Threading;
+using System.Windows.Forms;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.ZenlaFen;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.Tests
+{
+    /// <summary>
+    /// The program's main window, started once per test run as <c>MDIParent.Main</c> starts it up to the
+    /// registration check (which refuses here), then shown and run on its own UI thread. Jobs run on that thread
+    /// through <see cref="Run"/>: click tools with <c>InvokeToolClickEvent</c>, feed points through the tool's own
+    /// input with <see cref="Point"/>, read the model through <c>CyApp.ActiveDocument</c>.
+    /// </summary>
+    public static class ProgramWindow
+    {
+        static readonly object gate = new object();
+        static MDIParent window;
+        static Exception startFailure;
+
+        /// <summary>The program's folder (bin/): the test assemblies run from bin/tests/&lt;Name&gt;/.</summary>
+        public static string ProgramFolder
+        {
+            get { return Path.GetFullPath(Path.Combine(Path.GetDirectoryName(typeof(ProgramWindow).Assembly.Location), "..", "..")); }
+        }
+
+        /// <summary>Runs a job on the window's thread and rethrows what it throws; a job that does not end in
+        /// five minutes fails.</summary>
+        public static void Run(Action<MDIParent> job)
+        {
+            MDIParent main = Window;
+            Exception failure = null;
+            IAsyncResult done = main.BeginInvoke((MethodInvoker)delegate
+            {
+                try { job(main); }
+                catch (Exception e) { failure = e; }
+            });
+            if (!done.AsyncWaitHandle.WaitOne(300000))
+                throw new TimeoutException("the job did not end in the window");
+            if (failure != null)
+                ExceptionDispatchInfo.Capture(failure).Throw();
+        }
+
+        /// <summary>The shown window; the first call starts the program behind the registration check.</summary>
+        public static MDIParent Window
+        {
+            get
+            {
+                lock (gate)
+                {
+                    if (window == null && startFailure == null)
+                    {
+                        ManualResetEvent ready = new ManualResetEvent(false);
+                        Thread ui = new Thread(() =>
+                        {
+                            try { window = Start(); }
+                            catch (Exception e) { startFailure = e; }
+                            ready.Set();
+                            if (window != null)
+                                System.Windows.Forms.Application.Run(window);
+                        });
+                        ui.SetApartmentState(ApartmentState.STA);
+                        ui.IsBackground = true;
+                        ui.Start();
+                        if (!ready.WaitOne(300000))
+                            startFailure = new TimeoutException("the main window did not come up");
+                    }
+                    if (startFailure != null)
+                        throw new Exception("the main window failed to start", startFailure);
+                    return window;
+                }
+            }
+        }
+
+        static MDIParent Start()
+        {
+            // The start as MDIParent.Main runs it before it builds the window.
+            Torvolio.PrilaZo.GlobalConfig.Initialize();
+            Torvolio.PrilaZo.VersionResources.Initialize();
+            Torvolio.PrilaZo.IO.IOManager.Initialize();
+            Torvolio.PrilaZo.GlobalConfig.ReadExeConfigFile();
+            CyApp.Initialize();
+            Torvolio.PrilaZo.Update.UpdateManager.Initialize();
+            SplashScreen.ShowSplashScreen();
+            // The runner's folder is not the program's: the plug-ins of the program's folder are collected, and the
+            // libraries they name are found there, as the program finds them beside its exe.
+            string programFolder = ProgramFolder;
+            AppDomain.CurrentDomain.AssemblyResolve += (sender, args) =>
+            {
+                string file = Path.Combine(programFolder, new System.Reflection.AssemblyName(args.Name).Name + ".dll");
+                return File.Exists(file) ? System.Reflection.Assembly.LoadFrom(file) : null;
+            };
+            CyApp.PlugInHost.CollectPlugIns(Path.Combine(programFolder, "PlugIns"));
+            CyApp.RegisterCoreBaseObjectTypes();
+            CyApp.RegisterCoreBaseProperties();
+            Torvolio.CyVisu.Public.SceneManager.StartupInitialize();
+            CyApp.OnAppInitialized();
+
+            System.Windows.Forms.Application.EnableVisualStyles();
+            System.Windows.Forms.Application.DoEvents();
+            MDIParent main = new MDIParent();
+            main.StartPosition = FormStartPosition.CenterScreen;
+            // The first show reports plug-ins that failed to load and expired trials in modal boxes: OK them.
+            Answering("OK", main.Show);
+            System.Windows.Forms.Application.DoEvents();
+            return main;
+        }
+
+        /// <summary>Runs an action while a user answers every modal form that comes up (message boxes,
+        /// dialogs) by clicking its button with the given text; returns the texts of the forms answered.</summary>
+        public static List<string> Answering(string button, Action action)
+        {
+            return Answering(form => form.Controls.Cast<Control>().Concat(AllControls(form)).OfType<Button>()
+                .FirstOrDefault(b => b.Text.Replace("&", "") == button), action);
+        }
+
+        /// <summary>Runs an action while a user answers each modal form that comes up with the button that
+        /// <paramref name="choose"/> picks (null: leaves the form open).</summary>
+        public static List<string> Answering(Func<Form, Button> choose, Action action)
+        {
+            List<string> answered = new List<string>();
+            System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
+            user.Tick += (s, e) =>
+            {
+                foreach (Form box in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.Modal && f.Visible).ToList())
+                {
+                    Button button = choose(box);
+                    if (button == null)
+                        continue;
+                    answered.Add(box.Text + ": " + string.Join(" ", AllControls(box).OfType<Label>().Select(l => l.Text)));
+                    button.PerformClick();
+                }
+            };
+            user.Start();
+            try { action(); }
+            finally { user.Stop(); user.Dispose(); }
+            return answered;
+        }
+
+        /// <summary>Feeds a point to the active document's current tool as the view does, through the tool's own
+        /// input; returns the tool's result.</summary>
+        public static Tool.Result Point(double x, double y, double z = 0)
+        {
+            Tool tool = CyApp.ActiveDocument.ToolStack.Peek();
+            if (tool == null)
+                throw new InvalidOperationException("no tool is running");
+            tool.CurrentTransferPoint = new Vector3(x, y, z);
+            Tool.Result result = tool.TransferPoint();
+            tool.HandleToolResult(result);
+            return result;
+        }
+
+        /// <summary>Every control below a parent, depth first.</summary>
+        public static IEnumerable<Control> AllControls(Control parent)
+        {
+            foreach (Control control in parent.Controls)
+            {
+                yield return control;
+                foreach (Control child in AllControls(control))
+                    yield return child;
+            }
+        }
+    }
+}
