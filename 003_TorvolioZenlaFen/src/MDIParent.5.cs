@@ -514,6 +514,8 @@ namespace Torvolio.ZenlaFen
             var cyFileType6 = IOManager.IORegistry[CyFileType.ObjectGroups];
             cyFileType6.Loaders.Add(new ObjectGroupLoader());
             cyFileType6.Writers.Add(new ObjectGroupWriter());
+            // dropped on a view, object groups are mesh data files placed by their category's tool
+            IOManager.IORegistry[CyFileType.MeshData].Loaders.Add(new ObjectGroupLoader());
 
             AECManager.Initialize();
 

@@ -2409,7 +2409,7 @@ namespace Torvolio.CyCatalog
           _CatalogListView.UpdateListView();
         }
       }
-      else if ( fileType == CyFileType.Graphics2D )
+      else if ( fileType == CyFileType.Symbol )
       {
         var infoSymbol = new InfoSymbol( fileName, text, items );
         if ( infoSymbol.ShowDialog() == DialogResult.OK )
@@ -2478,7 +2478,7 @@ namespace Torvolio.CyCatalog
           _CatalogListView.UpdateListView();
         }
       }
-      else if ( node.ProductType == CyFileType.Graphics2D )
+      else if ( node.ProductType == CyFileType.Symbol )
       {
         new InfoSymbol( node.AssemblyDrawingPath, string.Empty, tn ).ShowDialog();
       }
@@ -2707,12 +2707,12 @@ namespace Torvolio.CyCatalog
           fileType = CyFileType.Object;
           break;
         case CatalogCategoryType.Graphics2D:
-          fileType = CyFileType.Graphics2D;
+          fileType = CyFileType.Symbol;
           break;
       }
 
       // Only objects, AEC elements and symbols can be opened this way.
-      if ( fileType == CyFileType.Object || fileType == CyFileType.Graphics2D )
+      if ( fileType == CyFileType.Object || fileType == CyFileType.Symbol )
       {
         var openDialog = new CyOpenFileDialog( fileType, IOManager.IORegistry[ fileType ].Loaders );
         if ( openDialog.ShowDialog( this ) == DialogResult.OK )
@@ -2750,7 +2750,7 @@ namespace Torvolio.CyCatalog
         case CatalogCategoryType.Projects:
           return IOManager.IORegistry[ CyFileType.Document ].LoadableFileTypes;
         case CatalogCategoryType.Graphics2D:
-          return IOManager.IORegistry[ CyFileType.Graphics2D ].LoadableFileTypes;
+          return IOManager.IORegistry[ CyFileType.Symbol ].LoadableFileTypes;
         case CatalogCategoryType.ObjectGroups:
           return IOManager.IORegistry[ CyFileType.ObjectGroups ].LoadableFileTypes;
         case CatalogCategoryType.Railings:

@@ -180,7 +180,7 @@ namespace Torvolio.CyCatalog
                     PersistentSymbol symbol = null;
                     // The loader is chosen by the file extension. If the registered loader is not
                     // a SymbolLoader, the cast yields null and nothing is loaded.
-                    SymbolLoader sl = IOManager.IORegistry[CyFileType.Graphics2D].FindLoaderByExtension(this.fileName) as SymbolLoader;
+                    SymbolLoader sl = IOManager.IORegistry[CyFileType.Symbol].FindLoaderByExtension(this.fileName) as SymbolLoader;
 
                     if (sl != null)
                         symbol = sl.LoadSymbol(this.fileName);

@@ -788,7 +788,7 @@ namespace Torvolio.CyCatalog
       {
       // The loader is chosen by the file's extension, so only extensions registered for symbol
       // files show a preview. If no loader matches, the view stays empty.
-      IGraphics2DLoader loader = IOManager.IORegistry[CyFileType.Graphics2D].FindLoaderByExtension( strSymbolFileName ) as IGraphics2DLoader;
+      IGraphics2DLoader loader = IOManager.IORegistry[CyFileType.Symbol].FindLoaderByExtension( strSymbolFileName ) as IGraphics2DLoader;
       if( loader != null )
         {
         SymbolLoader symbolLoader = loader as SymbolLoader;

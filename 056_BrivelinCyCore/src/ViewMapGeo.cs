@@ -600,7 +600,7 @@ namespace Torvolio.CyCore
 
             // The file name and type come from OnDragEnter, because the drop event itself is not
             // read. A drop without a resolved type is ignored.
-            if (string.IsNullOrEmpty(lastDragFileName) || lastDragFileType == CyFileType.Unknown)
+            if (string.IsNullOrEmpty(lastDragFileName) || lastDragFileType == CyFileType.None)
                 return;
 
             StartInsertionTool(lastDragFileName, lastDragFileType, e.KeyState);
@@ -618,7 +618,7 @@ namespace Torvolio.CyCore
             if (string.IsNullOrEmpty(fileName))
             {
                 lastDragFileName = null;
-                lastDragFileType = CyFileType.Unknown;
+                lastDragFileType = CyFileType.None;
                 return;
             }
 
@@ -1395,7 +1395,7 @@ namespace Torvolio.CyCore
             if (string.IsNullOrEmpty(fileName) || !File.Exists(fileName))
                 return false;
 
-            if (IOManager.IORegistry[CyFileType.Mesh].IsSupportedFileType(fileName) ||
+            if (IOManager.IORegistry[CyFileType.SceneNode].IsSupportedFileType(fileName) ||
                 IOManager.IORegistry[CyFileType.Texture].IsSupportedFileType(fileName) ||
                 IOManager.IORegistry[CyFileType.Material].IsSupportedFileType(fileName) ||
                 IOManager.IORegistry[CyFileType.Image].IsSupportedFileType(fileName))
@@ -1470,7 +1470,7 @@ namespace Torvolio.CyCore
                     // could be a MeshData file that contains information about the object type
                     ISceneNode tmpNode = null;
 
-                    if (fileType == CyFileType.Mesh)
+                    if (fileType == CyFileType.SceneNode)
                     {
                         tmpNode = SceneManager.LoadSceneNode(fileName);
                         if (tmpNode == null)
@@ -1505,11 +1505,11 @@ namespace Torvolio.CyCore
                             }
                         }
                     }
-                    else if (fileType == CyFileType.Mesh)
+                    else if (fileType == CyFileType.MeshData)
                     {
                         // retrieve proper ToolPlaceObject type
                         foreach (IFileTypeCategory tmpCategory in IOManager.IOCategories)
-                            if (tmpCategory.FileType == CyFileType.Mesh)
+                            if (tmpCategory.FileType == CyFileType.MeshData)
                             {
                                 if (ToolPlaceObject.SpecializedToolTypes.ContainsKey(tmpCategory))
                                 {

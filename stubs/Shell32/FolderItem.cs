@@ -31,10 +31,12 @@ namespace Shell32
             get { return this.isFolder; }
         }
 
-        /// <summary>Gets whether the item can be browsed into (a folder).</summary>
+        /// <summary>Gets whether the item can be hosted in the shell's browser frame (as the shell tells for
+        /// items such as zip files; plain folders and files are not): this stand-in lists only plain folders
+        /// and files, so never.</summary>
         public bool IsBrowsable
         {
-            get { return this.isFolder; }
+            get { return false; }
         }
 
         /// <summary>Gets whether the item is part of the file system (always: this stand-in lists only it).</summary>

@@ -4,6 +4,14 @@
  * numbers of named window messages: the same name (compared without regard to case, like
  * Windows) gets the same number, in the range 0xC000..0xFFFF that Windows uses for them; 0 when
  * the name is empty or the range is used up. The names live as long as the process.
+ * SetFocus/GetFocus keep the window that last asked for the keyboard focus (the windows
+ * themselves are Mono's, which keeps its own focus). SendMessage answers the messages that
+ * the program sends to its list views' native windows: LVM_SETEXTENDEDLISTVIEWSTYLE keeps the
+ * extended style of each window (the bits of the mask in wParam, all bits when it is 0) and
+ * hands back the previous one, LVM_GETEXTENDEDLISTVIEWSTYLE hands it out; every other
+ * message finds no native window procedure here and gives 0. GetDC hands out a device context
+ * of a window (of the screen for 0), ReleaseDC gives it back (1 when it was handed out for
+ * that window, else 0).
  */
 #include <stdlib.h>
 #include <string.h>
@@ -34,4 +42,74 @@ int RegisterWindowMessage(const char *lpString)
 int RegisterWindowMessageA(const char *lpString)
 {
     return RegisterWindowMessage(lpString);
+}
+
+static void *focus;
+
+void *SetFocus(void *hWnd)
+{
+    void *previous = focus;
+    focus = hWnd;
+    return previous;
+}
+
+void *GetFocus(void)
+{
+    return focus;
+}
+
+#define LVM_SETEXTENDEDLISTVIEWSTYLE 0x1036
+#define LVM_GETEXTENDEDLISTVIEWSTYLE 0x1037
+#define MAXWINDOWS 1024
+
+static struct { void *hwnd; long style; } liststyles[MAXWINDOWS];
+static int liststylecount;
+
+static long *ListStyleOf(void *hWnd, int create)
+{
+    int i;
+    for (i = 0; i < liststylecount; i++)
+        if (liststyles[i].hwnd == hWnd)
+            return &liststyles[i].style;
+    if (!create || liststylecount == MAXWINDOWS)
+        return NULL;
+    liststyles[liststylecount].hwnd = hWnd;
+    liststyles[liststylecount].style = 0;
+    return &liststyles[liststylecount++].style;
+}
+
+long SendMessage(void *hWnd, unsigned int Msg, long wParam, long lParam)
+{
+    long *style, previous;
+    switch (Msg) {
+    case LVM_GETEXTENDEDLISTVIEWSTYLE:
+        style = ListStyleOf(hWnd, 0);
+        return style ? *style : 0;
+    case LVM_SETEXTENDEDLISTVIEWSTYLE:
+        style = ListStyleOf(hWnd, 1);
+        if (!style) return 0;
+        previous = *style;
+        if (wParam == 0) wParam = -1;
+        *style = (previous & ~wParam) | (lParam & wParam);
+        return previous;
+    default:
+        return 0;
+    }
+}
+
+typedef struct { void *hwnd; } DeviceContext;
+
+void *GetDC(void *hWnd)
+{
+    DeviceContext *dc = malloc(sizeof *dc);
+    if (dc) dc->hwnd = hWnd;
+    return dc;
+}
+
+int ReleaseDC(void *hWnd, void *hDC)
+{
+    DeviceContext *dc = hDC;
+    if (!dc || dc->hwnd != hWnd) return 0;
+    free(dc);
+    return 1;
 }

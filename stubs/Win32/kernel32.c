@@ -3,7 +3,7 @@
  * creates its core (LlCore.PreloadLibraries), built as libkernel32.so (Mono finds it for
  * "kernel32.dll"). SetErrorMode keeps the process error mode; LoadLibrary loads a library with
  * dlopen (the name as given, else lib<name>.so) and hands out a small module number, 0 when the
- * library is not found; FreeLibrary releases it again.
+ * library is not found; FreeLibrary releases it again. Critical sections: see below.
  */
 #include <dlfcn.h>
 #include <stdio.h>
@@ -48,4 +48,53 @@ void FreeLibrary(int handle)
         dlclose(modules[handle - 1]);
         modules[handle - 1] = NULL;
     }
+}
+
+/*
+ * Critical sections (InitializeCriticalSection, EnterCriticalSection, LeaveCriticalSection): the
+ * caller's CRITICAL_SECTION keeps, in its first field (DebugInfo), a recursive mutex made on
+ * initialization, so a thread may enter again what it holds, as on Windows; the other fields
+ * tell the holding thread and how often it entered.
+ */
+#include <pthread.h>
+#include <stdlib.h>
+
+typedef struct {
+    pthread_mutex_t *mutex;     /* DebugInfo */
+    int lockCount;
+    int recursionCount;
+    unsigned long owningThread;
+    void *lockSemaphore;
+    unsigned long spinCount;
+} CRITICAL_SECTION;
+
+void InitializeCriticalSection(CRITICAL_SECTION *cs)
+{
+    pthread_mutexattr_t attr;
+    if (!cs) return;
+    memset(cs, 0, sizeof *cs);
+    cs->lockCount = -1;
+    cs->mutex = malloc(sizeof *cs->mutex);
+    if (!cs->mutex) return;
+    pthread_mutexattr_init(&attr);
+    pthread_mutexattr_settype(&attr, PTHREAD_MUTEX_RECURSIVE);
+    pthread_mutex_init(cs->mutex, &attr);
+    pthread_mutexattr_destroy(&attr);
+}
+
+void EnterCriticalSection(CRITICAL_SECTION *cs)
+{
+    if (!cs || !cs->mutex) return;
+    pthread_mutex_lock(cs->mutex);
+    cs->owningThread = (unsigned long)pthread_self();
+    cs->recursionCount++;
+    cs->lockCount++;
+}
+
+void LeaveCriticalSection(CRITICAL_SECTION *cs)
+{
+    if (!cs || !cs->mutex || cs->recursionCount <= 0) return;
+    cs->lockCount--;
+    if (--cs->recursionCount == 0) cs->owningThread = 0;
+    pthread_mutex_unlock(cs->mutex);
 }

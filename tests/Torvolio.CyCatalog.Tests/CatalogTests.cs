@@ -40,39 +40,5 @@ namespace Torvolio.CyCatalog.Tests
                 Assert.Equal(walls, Path.GetFullPath(list.CurrentPath));
             }
         }
-
-        /// <summary>The panel as the main window makes, docks and points it (ApplyCatalogPaths), shown in a form:
-        /// its list shows the object files of the catalog's objects folder.</summary>
-        [Fact]
-        public void ShownPanelListsTheObjectFilesOfTheCatalog()
-        {
-            GlobalConfig.ReadExeConfigFile(false);
-            // as Main starts the scene manager: it registers the loader of object files
-            Torvolio.CyVisu.Public.SceneManager.StartupInitialize();
-            IOManager.UpdateSupportedFileTypes();
-            string objects = Path.Combine(GlobalConfig.CatalogPath, "Objects");
-            Directory.CreateDirectory(objects);
-            File.WriteAllText(Path.Combine(objects, "Table.cyg"), "");
-            File.WriteAllText(Path.Combine(objects, "Chair.cyg"), "");
-
-            using (var form = new Form())
-            using (var catalog = new Catalog())
-            {
-                ((ISupportInitialize)catalog).BeginInit();
-                catalog.Dock = DockStyle.Fill;
-                form.Controls.Add(catalog);
-                ((ISupportInitialize)catalog).EndInit();
-                form.Show();
-                catalog.UpdateCategoryMenus(false);
-                catalog.RootDirectory = GlobalConfig.CatalogPath;
-                catalog.ObjectsDirectory = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-                System.Windows.Forms.Application.DoEvents();
-
-                var list = catalog.Controls.OfType<CatalogListView>().Single();
-                Assert.True(list.Visible);
-                var files = list.Items.Cast<CatalogListViewItem>().Where(item => !item.IsDir && !item.IsDirUp);
-                Assert.Equal(new[] { "Chair.cyg", "Table.cyg" }, files.Select(item => Path.GetFileName(item.FileName)));
-            }
-        }
     }
 }

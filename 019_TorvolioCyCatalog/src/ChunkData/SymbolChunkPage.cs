@@ -97,8 +97,8 @@ namespace Torvolio.CyCatalog.ChunkData
 		{
 			try
 			{
-				IORegister	reg				= IOManager.IORegistry[CyFileType.Graphics2D];
-				var			dialog			= new CyOpenFileDialog( CyFileType.Graphics2D, reg.Loaders );
+				IORegister	reg				= IOManager.IORegistry[CyFileType.Symbol];
+				var			dialog			= new CyOpenFileDialog( CyFileType.Symbol, reg.Loaders );
 
 				if (dialog.ShowDialog() == DialogResult.OK)
 				{

@@ -15,7 +15,7 @@ namespace Torvolio.CyCore.Serialization
 		{
 			this.supportedFileTypes = new FileTypeDescriptionList(1);
 			this.supportedFileTypes.Add(new FileTypeDescription(
-				ResourceHelper.GetString("PowerSymbol.Dialog.Filter.CysFiles"), "cys"));
+				ResourceHelper.GetString("PowerSymbol.Dialog.Filter.CysFiles"), ".cys"));
 		}
 
 		public override string Name

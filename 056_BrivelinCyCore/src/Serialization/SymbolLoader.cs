@@ -28,7 +28,7 @@ namespace Torvolio.CyCore.Serialization
 		{
 			this.supportedFileTypes = new FileTypeDescriptionList(1);
 			this.supportedFileTypes.Add(new FileTypeDescription(
-				ResourceHelper.GetString("Symbol.Dialog.Filter.CpsFiles"), "cys"));
+				ResourceHelper.GetString("Symbol.Dialog.Filter.CpsFiles"), ".cys"));
 		}
 
 		public virtual string Name

@@ -21,10 +21,10 @@ namespace Torvolio.CyCore.Serialization
 		public SymbolWriter()
 			: base(1)
 		{
-			// The returned index is not used; registering the "cys" extension here is what
+			// The returned index is not used; registering the ".cys" extension here is what
 			// ValidateFileExtension relies on when saving.
 			int idx = SupportedFileTypes.Add(new FileTypeDescription(
-				ResourceHelper.GetString("Symbol.Dialog.Filter.CpsFiles"), "cys"));
+				ResourceHelper.GetString("Symbol.Dialog.Filter.CpsFiles"), ".cys"));
 		}
 
 		#endregion ---- Constructor ------------------------------------------------

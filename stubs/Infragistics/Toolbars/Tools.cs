@@ -116,7 +116,15 @@ namespace Infragistics.Win.UltraWinToolbars
             }
         }
 
-        public DropDownArrowStyle DropDownArrowStyle { get; set; }
+        /// <summary>The style of the drop-down arrow: a tool on a toolbar that sets none has its root tool's (the
+        /// designer sets it on the root).</summary>
+        public DropDownArrowStyle DropDownArrowStyle
+        {
+            get { return dropDownArrowStyle == DropDownArrowStyle.Default && Root is PopupMenuTool root && !ReferenceEquals(root, this) ? root.dropDownArrowStyle : dropDownArrowStyle; }
+            set { dropDownArrowStyle = value; }
+        }
+
+        private DropDownArrowStyle dropDownArrowStyle;
         public PopupMenuSettings Settings { get; } = new PopupMenuSettings();
 
         /// <summary>Check mark shown on the menu's item (kept on the root tool).</summary>

@@ -275,7 +275,7 @@ public sealed partial class AECManager
 			// The object-group registry entry is refreshed before its category is created, and its
 			// details text is set right after the category is added.
 			IOManager.IORegistry[CyFileType.ObjectGroups].UpdateSupportedFileTypes();
-			AECCategory aECCategory14 = new AECCategory(AECCategoryType.ObjectGroups, CyFileType.ObjectGroups, 11);
+			AECCategory aECCategory14 = new AECCategory(AECCategoryType.ObjectGroups, CyFileType.MeshData, 11);
 			aECCategory14.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory14);
 			IOManager.IORegistry[CyFileType.ObjectGroups].FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strObjectGroupsPlural;

@@ -2308,6 +2308,8 @@ namespace Torvolio.CyVisu.Public
 					// Registering loaders/writers for scene nodes
 					IOManager.IORegistry[CyFileType.Mesh].Loaders.Add(new CygSceneNodeLoader());
 					IOManager.IORegistry[CyFileType.Mesh].Writers.Add(new CYGObjectWriter());
+					// the views tell dropped scene node files by their own register (ViewMapGeo.IsDropableFile)
+					IOManager.IORegistry[CyFileType.SceneNode].Loaders.Add(new CygSceneNodeLoader());
 
 					// Registering factories to create renderer implementations
 					ms_rendererFactories.Add(new BaseRendererFactory());

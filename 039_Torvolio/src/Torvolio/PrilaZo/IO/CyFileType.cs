@@ -35,6 +35,9 @@ namespace Torvolio.PrilaZo.IO {
         DrawIdent,
         NC_ROOF,
         BrasaVelLibrary,
+        SceneNode,
+        MeshData,
+        None,
         Unknown = 98,
         Custom = 99,
     }

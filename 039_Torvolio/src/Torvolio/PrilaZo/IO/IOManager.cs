@@ -152,6 +152,16 @@ namespace Torvolio.PrilaZo.IO
         /// </summary>
         public static CyFileType GetTypeOfFile(string fileName)
         {
+            // Scene node and mesh data files are named by these types first: the registers of the
+            // wider kinds (meshes, object groups) read them too.
+            foreach (CyFileType fileType in new[] { CyFileType.SceneNode, CyFileType.MeshData })
+            {
+                if (ioRegistry[fileType].IsSupportedFileType(fileName))
+                {
+                    return fileType;
+                }
+            }
+
             bool custom = false;
             foreach (int id in ioRegistry.FileTypeIDs)
             {

@@ -48,7 +48,7 @@ namespace Torvolio.CyGUI.Controls
 				case CatalogCategoryType.Projects:
 					return CyFileType.Document;
 				case CatalogCategoryType.Graphics2D:
-					return CyFileType.Graphics2D;
+					return CyFileType.Symbol;
 				case CatalogCategoryType.Patterns:
 					return CyFileType.Pattern;
 				case CatalogCategoryType.ObjectGroups:

@@ -1,0 +1,222 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Infragistics.Win.UltraWinToolbars;
+using Torvolio.CyCatalog.Addresses;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI.Controls;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Torvolio.CyCatalog.Tests
+{
+    /// <summary>
+    /// The catalog's jobs in the program's window: its shipped folders, symbols and object groups dropped from it on
+    /// a plan, the addresses view. The test folder is the catalog root (App.config), with the shipped folders.
+    /// </summary>
+    public class CatalogJobTests
+    {
+        /// <summary>Each content tab shows its shipped folder, and the folder the item the program wrote.</summary>
+        [Fact]
+        public void TheCatalogListsItsShippedFolders()
+        {
+            ProgramWindow.Run(window =>
+            {
+                foreach (var shipped in new[] { new[] { "Objects", "Box.cyg" }, new[] { "Graphics2D", "Square.cys" }, new[] { "ObjectGroups", "Square.cyo" } })
+                {
+                    CatalogListView list = ShowCategory(window, shipped[0]);
+                    CatalogListViewItem folder = list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && item.IsDir && Path.GetFileName(item.FileName) == "Basics");
+                    Assert.Equal(Path.Combine(Root, shipped[0], "Basics"), Path.GetFullPath(folder.FileName));
+                    list.CurrentPath = folder.FileName;
+                    Assert.Contains(shipped[1], Files(list));
+                }
+            });
+        }
+
+        /// <summary>Objects selected on a plan are saved as a symbol into the 2D graphics folder; the catalog lists
+        /// the symbol, and dropped from there on the plan it is placed at the point clicked.</summary>
+        [Fact]
+        public void ASavedSymbolIsListedAndPlacedByDrop()
+        {
+            string symbol = Path.Combine(Root, "Graphics2D", "Basics", "Saved" + Guid.NewGuid().ToString("N") + ".cys");
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    View2D view = NewPlan(window);
+                    Document doc = view.Document;
+                    var lines = new SelectionList();
+                    foreach (double x in new[] { 0.0, 2.0 })
+                    {
+                        var line = new BaseLine(doc, true, new CyMath.Vector3(x, 0, 0), new CyMath.Vector3(x + 1, 1, 0), new Line2DProperties(typeof(BaseLine)));
+                        doc.InsertExclusively(line, view.ViewMap, "Line");
+                        lines.Add(new Selection(line, 0.0));
+                    }
+                    doc.SelectObjects(lines, true);
+                    ((ViewMan2D)((ViewMap2D)view.ViewMap).ViewMan).SaveSelectedObjectsAsSymbol(symbol, null);
+
+                    CatalogListView list = ShowCategory(window, "Graphics2D");
+                    list.CurrentPath = Path.GetDirectoryName(symbol);
+                    string listed = list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFullPath(item.FileName) == symbol).FileName;
+
+                    Drop(view, listed);
+                    Assert.IsType<ToolPlaceSymbol>(doc.ToolStack.Peek());
+                    ProgramWindow.Point(10, 5);
+                    BSymbol placed = view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BSymbol>().Single();
+                    Assert.Equal(symbol, placed.FileName);
+                    Assert.Equal(2, placed.V2DObjects.Cast<object>().Count(o => o.GetType().Name == "V2DLine"));
+                });
+            }
+            finally
+            {
+                File.Delete(symbol);
+            }
+        }
+
+        /// <summary>The shipped object group, listed in its tab and dropped on a plan, places its lines where the
+        /// user clicks.</summary>
+        [Fact]
+        public void AnObjectGroupIsPlacedByDrop()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewPlan(window);
+                CatalogListView list = ShowCategory(window, "ObjectGroups");
+                list.CurrentPath = Path.Combine(Root, "ObjectGroups", "Basics");
+
+                Drop(view, Assert.Single(Files(list).Select(file => Path.Combine(list.CurrentPath, file))));
+                Assert.IsType<ToolPlaceObjectGroup>(view.Document.ToolStack.Peek());
+                ProgramWindow.Point(20, 10);
+                BaseLine[] placed = view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BaseLine>().ToArray();
+                Assert.Equal(5, placed.Length);
+                Assert.Contains(placed, line => line.StartPoint == new CyMath.Vector3(19.5, 9.5, 0));
+            });
+        }
+
+        /// <summary>A file of no kind the plan takes is refused: the drag over the plan shows no drop, and nothing
+        /// is started or added.</summary>
+        [Fact]
+        public void ADroppedTextFileIsRefused()
+        {
+            string text = Path.Combine(Root, "Notes" + Guid.NewGuid().ToString("N") + ".txt");
+            File.WriteAllText(text, "not a drawing");
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    View2D view = NewPlan(window);
+                    int objects = view.ActiveFoil.BaseObjectList.Count;
+                    Assert.Equal(DragDropEffects.None, Drop(view, text));
+                    Assert.True(view.Document.ToolStack.IsEmpty);
+                    Assert.Equal(objects, view.ActiveFoil.BaseObjectList.Count);
+                });
+            }
+            finally
+            {
+                File.Delete(text);
+            }
+        }
+
+        /// <summary>The addresses view lists the address of the shipped address database that its search dialog
+        /// finds.</summary>
+        [Fact]
+        public void TheAddressesViewListsTheAddressItsSearchFinds()
+        {
+            ProgramWindow.Run(window =>
+            {
+                window.ShowCatalogPage();
+                Catalog catalog = ProgramWindow.AllControls(window).OfType<Catalog>().Single();
+                Click(catalog, "Architects");
+                Click(catalog, "SearchPlaner");
+                Form search = window.OwnedForms.Single(form => form.GetType().Name == "AddressSearchForm");
+                ProgramWindow.AllControls(search).OfType<Button>().Single(button => button.Name == "btnStartSearch").PerformClick();
+                ListView addresses = ProgramWindow.AllControls(catalog).OfType<AdressDataInfoControl>().Single().Controls.OfType<ListView>().Single();
+                Assert.Contains(addresses.Items.Cast<ListViewItem>(), item => item.Text == "Example Planning Office" && item.SubItems[3].Text == "Example Town");
+                search.Close();
+                Click(catalog, "Catalog");
+            });
+        }
+
+        /// <summary>The catalog root: the test folder (App.config), to which the shipped folders are copied.</summary>
+        static string Root
+        {
+            get { return Path.GetDirectoryName(typeof(CatalogJobTests).Assembly.Location); }
+        }
+
+        /// <summary>File/New: a new document in a 2D view.</summary>
+        static View2D NewPlan(MDIParent window)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            System.Windows.Forms.Application.DoEvents();
+            return window.MdiChildren.OfType<View2D>().Single(v => v.Document == CyApp.ActiveDocument);
+        }
+
+        /// <summary>Shows a content tab of the catalog with its button on the catalog's toolbar; returns its list,
+        /// brought to the tab's folder.</summary>
+        static CatalogListView ShowCategory(MDIParent window, string key)
+        {
+            // the user brings the catalog's panel to the front (File/New shows the documents' one)
+            window.ShowCatalogPage();
+            Catalog catalog = ProgramWindow.AllControls(window).OfType<Catalog>().Single();
+            Click(catalog, "Catalog");
+            Click(catalog, key);
+            System.Windows.Forms.Application.DoEvents();
+            CatalogListView list = ProgramWindow.AllControls(catalog).OfType<CatalogListView>().Single(l => l.Visible);
+            // the tab shows its folder, or the sub-folder last visited in it: the user goes up to the folder
+            string folder = Path.Combine(Root, key);
+            Assert.StartsWith(folder, Path.GetFullPath(list.CurrentPath));
+            list.CurrentPath = folder;
+            return list;
+        }
+
+        /// <summary>Clicks the button of a catalog toolbar tool.</summary>
+        static void Click(Catalog catalog, string key)
+        {
+            ToolStripItem item = Item(catalog, key);
+            if (item is ToolStripSplitButton)
+                ((ToolStripSplitButton)item).PerformButtonClick();
+            else
+                item.PerformClick();
+        }
+
+        /// <summary>The item that shows a catalog toolbar tool.</summary>
+        static ToolStripItem Item(Catalog catalog, string key)
+        {
+            ToolStripItem[] items = ProgramWindow.AllControls(catalog).OfType<ToolStrip>().SelectMany(strip => strip.Items.Cast<ToolStripItem>())
+                .Where(i => i.Tag is ToolBase && ((ToolBase)i.Tag).Key == key).ToArray();
+            Assert.True(items.Length > 0, key);
+            return items.FirstOrDefault(i => i is ToolStripSplitButton) ?? items[0];
+        }
+
+        static string[] Files(CatalogListView list)
+        {
+            return list.Items.Cast<CatalogListViewItem>().Where(item => !item.IsDirUp && !item.IsDir).Select(item => Path.GetFileName(item.FileName)).ToArray();
+        }
+
+        /// <summary>Drags a file (its name, as the catalog drags it) onto a view and drops it there; returns the
+        /// effect the view shows while dragging.</summary>
+        static DragDropEffects Drop(View2D view, string file)
+        {
+            var data = new DataObject(DataFormats.StringFormat, file);
+            var enter = new DragEventArgs(data, 0, 100, 100, DragDropEffects.All, DragDropEffects.None);
+            Raise(view, "OnDragEnter", enter);
+            // as on the desktop, a drag the view shows no effect for is not dropped there
+            if (enter.Effect != DragDropEffects.None)
+                Raise(view, "OnDragDrop", new DragEventArgs(data, 0, 100, 100, DragDropEffects.All, enter.Effect));
+            return enter.Effect;
+        }
+
+        static void Raise(Control control, string method, DragEventArgs args)
+        {
+            typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(DragEventArgs) }, null).Invoke(control, new object[] { args });
+        }
+    }
+}
