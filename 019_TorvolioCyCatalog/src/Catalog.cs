@@ -2417,7 +2417,7 @@ namespace Torvolio.CyCatalog
           SelectEditedItem( items, infoSymbol.ItemIndex );
         }
       }
-      else if ( fileType == CyFileType.ObjectGroups )
+      else if ( fileType == CyFileType.MeshData )
       {
         var infoGroup = new InfoGroup( fileName, text, items );
         if ( infoGroup.ShowDialog() == DialogResult.OK )
