@@ -68,6 +68,14 @@ namespace Torvolio.Tests
                         ui.SetApartmentState(ApartmentState.STA);
                         ui.IsBackground = true;
                         ui.Start();
+                        // The runner unloads the tests' domain at the end: the window's loop ends first, as
+                        // a thread waiting in the X event loop keeps the unload waiting.
+                        AppDomain.CurrentDomain.DomainUnload += (s, e) =>
+                        {
+                            if (window != null && window.IsHandleCreated)
+                                window.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
+                            ui.Join(30000);
+                        };
                         if (!ready.WaitOne(300000))
                             startFailure = new TimeoutException("the main window did not come up");
                     }

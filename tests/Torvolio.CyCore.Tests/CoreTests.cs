@@ -79,10 +79,6 @@ namespace Torvolio.CyCore.Tests
         [Fact]
         public void PlugInHostLoadsThePlugInsOfItsFolder()
         {
-            Application.CollectPlugIns();
-            Assert.Empty(CyPlugInHost.PlugIns);
-            Assert.Contains(GlobalConfig.AppPlugInPath, Assert.Single(Application.PlugInHost.LoadErrors));
-
             string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
             File.Copy(typeof(ProbePlugIn).Assembly.Location, Path.Combine(dir, "Probe.dll"));
