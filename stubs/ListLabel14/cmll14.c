@@ -8,8 +8,10 @@
  *  - projects are held as an object model (DOM) in memory: named sub-objects (made on first
  *    access), ordered child lists and string properties; LlProjectSave writes the DOM to a text
  *    file that LlProjectOpen reads back;
- *  - every print start answers "no printer" (-11), every designer, dialog or preview window
- *    "not available" (-23); expressions are not evaluated (-45).
+ *  - an export writes the variables and the rows of fields handed to it into the export file, in
+ *    the plainest form of the file's format (see "export printing"); every other print start
+ *    answers "no printer" (-11), every designer, dialog or preview window "not available" (-23);
+ *    expressions are not evaluated (-45).
  * Return codes (the wrapper's LLException maps them): -1 error, -2 bad handle, -11 no printer,
  * -18 parameter, -20 unknown property, -22 file not found, -23 no designer/UI, -24 cannot create
  * file, -44 buffer too small, -45 expression error.
@@ -248,6 +250,7 @@ int LlGetErrortextA(int nIndex, char *pszBuffer, int nBufSize)
 }
 
 /* ---- variables, fields, chart fields ---- */
+static void printfield(int hLlJob, const char *name, const char *contents);
 static int define(int hLlJob, int which, const char *name, const char *contents, int type)
 {
     job *j = getjob(hLlJob);
@@ -256,6 +259,7 @@ static int define(int hLlJob, int which, const char *name, const char *contents,
     if (!name || !*name) return ERR_PARAMETER;
     l = which == 0 ? &j->variables : which == 1 ? &j->fields : which == 2 ? &j->chartfields : &j->sumvars;
     list_set(l, name, contents, type);
+    if (which == 1) printfield(hLlJob, name, contents);
     return 0;
 }
 static char *handletext(void *h) { static char buf[32]; sprintf(buf, "%p", h); return buf; }
@@ -366,25 +370,400 @@ int LlDesignerGetOptionStringA(int j, int i, char *b, int s) { return getstr(j, 
 void LlSetDlgboxMode(int nMode) { dlgboxmode = nMode; }
 int LlGetDlgboxMode(void) { return dlgboxmode; }
 
+/* ---- export printing ----
+ * An export (the wrapper's print mode 1) writes what the program hands over: the variables as they
+ * stand at the first page and, for every LlPrintFields, the fields defined since the last one, as a
+ * row of the current table. The tables are walked as the wrapper's data binding declares them
+ * (LlDbAddTable, LlDbAddTableRelation): every root table in turn, and after each row the child
+ * tables of that row (answer -996 until each has been printed). At LlPrintEnd the rows go to the
+ * export file in the plainest form of its format, chosen by the file's extension (.pdf, .htm or
+ * .html, .csv, .rtf; any other: text). Printing and previews still answer that there is no printer. */
+#define PRINT_EXPORT 1
+#define PRNOPTSTR_EXPORT 0
+#define PRNOPTSTR_DESTINATION 2
+#define WRN_TABLECHANGE -996
+#define MAXDEPTH 16
+
+typedef struct relation { char *child, *parent, *name; struct relation *next; } relation;
+typedef struct row { int variables; char *table; list cells; struct row *next; } row;
+typedef struct printstate {
+    int printing, pages;
+    char *title;
+    list pending;
+    row *rows;
+    char *stack[MAXDEPTH], *stackrel[MAXDEPTH]; int nextkid[MAXDEPTH], depth, root;
+} printstate;
+
+static relation *relations[MAXJOBS];
+static printstate prints[MAXJOBS];
+
+static void clearrelations(int h)
+{
+    relation *r, *n;
+    if (!getjob(h)) return;
+    for (r = relations[h - 1]; r; r = n) { n = r->next; free(r->child); free(r->parent); free(r->name); free(r); }
+    relations[h - 1] = NULL;
+}
+static int addrelation(int h, const char *child, const char *parent, const char *name)
+{
+    relation *r, **p;
+    if (!getjob(h)) return ERR_BAD_HANDLE;
+    if (!child || !parent) return ERR_PARAMETER;
+    r = calloc(1, sizeof(relation));
+    r->child = dupstr(child); r->parent = dupstr(parent); r->name = dupstr(name);
+    for (p = &relations[h - 1]; *p; p = &(*p)->next) ;
+    *p = r;
+    return 0;
+}
+/* The tables that are no relation's child (the static table has no data); with names, the nth one. */
+static int roottables(int h, const char **nth)
+{
+    entry *e; relation *r; int n = 0, want = nth && *nth ? atoi(*nth) : -1;
+    for (e = getjob(h)->tables.first; e; e = e->next) {
+        if (strcmp(e->name, "LLStaticTable") == 0) continue;
+        for (r = relations[h - 1]; r && strcmp(r->child, e->name) != 0; r = r->next) ;
+        if (r) continue;
+        if (n++ == want) { *nth = e->name; return n; }
+    }
+    return n;
+}
+static const char *roottable(int h, int index) { char buf[16]; const char *p = buf; sprintf(buf, "%d", index); return roottables(h, &p) > index ? p : NULL; }
+static relation *childrelation(int h, const char *parent, int index)
+{
+    relation *r;
+    for (r = relations[h - 1]; r; r = r->next) if (strcmp(r->parent, parent) == 0 && index-- == 0) return r;
+    return NULL;
+}
+static const char *currenttable(int h, int relationname)
+{
+    printstate *p = &prints[h - 1];
+    if (!p->printing || p->depth == 0) return "";
+    return relationname ? p->stackrel[p->depth - 1] : p->stack[p->depth - 1];
+}
+static void push(printstate *p, const char *table, const char *rel)
+{
+    if (p->depth == MAXDEPTH) return;
+    p->stack[p->depth] = (char *)table; p->stackrel[p->depth] = (char *)(rel ? rel : ""); p->nextkid[p->depth] = 0;
+    p->depth++;
+}
+
+static void clearrows(printstate *p)
+{
+    row *r, *n;
+    for (r = p->rows; r; r = n) { n = r->next; free(r->table); list_clear(&r->cells); free(r); }
+    p->rows = NULL;
+    list_clear(&p->pending);
+    free(p->title); p->title = NULL;
+    p->printing = p->pages = p->depth = p->root = 0;
+}
+static row *addrow(printstate *p, int variables, const char *table)
+{
+    row *r = calloc(1, sizeof(row)), **q;
+    r->variables = variables; r->table = dupstr(table);
+    for (q = &p->rows; *q; q = &(*q)->next) ;
+    *q = r;
+    return r;
+}
+
+static void printfield(int h, const char *name, const char *contents)
+{
+    entry *e;
+    if (!getjob(h) || !prints[h - 1].printing) return;
+    /* the parent row's fields that the data binding defines again under a relation prefix */
+    if (strchr(name, '@')) return;
+    e = list_add(&prints[h - 1].pending); e->name = dupstr(name); e->value = dupstr(contents);
+}
+
+static int printstart(int h, const char *project, int mode)
+{
+    FILE *f; char first[16] = ""; const char *base;
+    if (!getjob(h)) return ERR_BAD_HANDLE;
+    if (mode != PRINT_EXPORT) return ERR_NO_PRINTER;
+    if (!project || !(f = fopen(project, "r"))) return ERR_NOT_FOUND;
+    if (!fgets(first, sizeof first, f)) first[0] = 0;
+    fclose(f);
+    if (strncmp(first, "LL14PROJECT", 11) != 0) return ERR_GENERIC;
+    clearrows(&prints[h - 1]);
+    base = strrchr(project, '/'); if (!base) base = strrchr(project, '\\');
+    prints[h - 1].title = dupstr(base ? base + 1 : project);
+    if (strrchr(prints[h - 1].title, '.')) *strrchr(prints[h - 1].title, '.') = 0;
+    prints[h - 1].printing = 1;
+    if (roottable(h, 0)) push(&prints[h - 1], roottable(h, 0), "");
+    return 0;
+}
+
+static int printpage(int h)
+{
+    printstate *p; entry *e; row *r;
+    if (!getjob(h)) return ERR_BAD_HANDLE;
+    p = &prints[h - 1];
+    if (!p->printing) return ERR_NO_PRINTER;
+    if (p->pages++ == 0) {
+        r = addrow(p, 1, "");
+        for (e = getjob(h)->variables.first; e; e = e->next) { entry *c = list_add(&r->cells); c->name = dupstr(e->name); c->value = dupstr(e->value); }
+    }
+    return 0;
+}
+
+static int printfields(int h)
+{
+    printstate *p; row *r; relation *child;
+    if (!getjob(h)) return ERR_BAD_HANDLE;
+    p = &prints[h - 1];
+    if (!p->printing) return ERR_NO_PRINTER;
+    r = addrow(p, 0, currenttable(h, 0));
+    r->cells = p->pending;
+    p->pending.first = NULL; p->pending.count = 0;
+    if (p->depth > 0 && (child = childrelation(h, p->stack[p->depth - 1], 0)) != NULL) {
+        p->nextkid[p->depth - 1] = 1;
+        push(p, child->child, child->name);
+        return WRN_TABLECHANGE;
+    }
+    return 0;
+}
+
+static int printfieldsend(int h)
+{
+    printstate *p; relation *child; const char *next;
+    if (!getjob(h)) return ERR_BAD_HANDLE;
+    p = &prints[h - 1];
+    if (!p->printing) return ERR_NO_PRINTER;
+    list_clear(&p->pending);
+    if (p->depth > 1) {
+        p->depth--;
+        if ((child = childrelation(h, p->stack[p->depth - 1], p->nextkid[p->depth - 1])) != NULL) {
+            p->nextkid[p->depth - 1]++;
+            push(p, child->child, child->name);
+            return WRN_TABLECHANGE;
+        }
+        return 0;
+    }
+    if (p->depth == 1) {
+        p->depth = 0;
+        if ((next = roottable(h, ++p->root)) != NULL) { push(p, next, ""); return WRN_TABLECHANGE; }
+    }
+    return 0;
+}
+
+/* An export's "printer" is the export itself, its port the export file. */
+static char *destination(job *j);
+static int printerinfo(int h, char *prn, int nprn, char *port, int nport)
+{
+    char *path;
+    if (!getjob(h)) return ERR_BAD_HANDLE;
+    if (!prints[h - 1].printing) return ERR_NO_PRINTER;
+    path = destination(getjob(h));
+    copyout("Export", prn, nprn);
+    copyout(path, port, nport);
+    free(path);
+    return 0;
+}
+
+/* ---- the export file ---- */
+static const char *xparam(job *j, const char *key)
+{
+    entry *e; size_t n = strlen(key);
+    for (e = j->xparams.first; e; e = e->next) {
+        size_t len = strlen(e->name);
+        if (len > n && e->name[len - n - 1] == '|' && strcmp(e->name + len - n, key) == 0 && e->value && *e->value) return e->value;
+    }
+    return NULL;
+}
+/* The destination: the print option's file name, else the export parameters' path and file. */
+static char *destination(job *j)
+{
+    entry *e = list_findkey(&j->printoptionstrings, PRNOPTSTR_DESTINATION);
+    const char *file, *dir; char *path;
+    if (e && e->value && *e->value) return dupstr(e->value);
+    if (!(file = xparam(j, "Export.File")) && !(file = xparam(j, "FileName"))) return NULL;
+    if (!(dir = xparam(j, "Export.Path")) && !(dir = xparam(j, "PathName"))) return dupstr(file);
+    path = malloc(strlen(dir) + strlen(file) + 2);
+    sprintf(path, "%s%s%s", dir, dir[strlen(dir) - 1] == '/' ? "" : "/", file);
+    return path;
+}
+static int endswith(const char *s, const char *end)
+{
+    size_t a = strlen(s), b = strlen(end);
+    if (a < b) return 0;
+    for (s += a - b; *s; s++, end++) if ((*s | 32) != (*end | 32)) return 0;
+    return 1;
+}
+/* Next code point of a UTF-8 text (a stray byte counts as itself). */
+static unsigned utf8next(const char **s)
+{
+    const unsigned char *p = (const unsigned char *)*s; unsigned c = *p++; int more = 0;
+    if (c >= 0xF0 && c < 0xF8) { c &= 7; more = 3; } else if (c >= 0xE0) { c &= 15; more = 2; } else if (c >= 0xC0) { c &= 31; more = 1; }
+    while (more-- > 0 && (*p & 0xC0) == 0x80) c = c << 6 | (*p++ & 63);
+    *s = (const char *)p;
+    return c;
+}
+static void putescaped(FILE *f, const char *s, int format)
+{
+    while (s && *s) {
+        const char *start = s; unsigned c = utf8next(&s);
+        if (format == 'h') { if (c == '<') fputs("&lt;", f); else if (c == '>') fputs("&gt;", f); else if (c == '&') fputs("&amp;", f); else fwrite(start, 1, s - start, f); }
+        else if (format == 'c') { if (c == '"') fputs("\"\"", f); else fwrite(start, 1, s - start, f); }
+        else if (format == 'r') { if (c == '\\' || c == '{' || c == '}') fprintf(f, "\\%c", c); else if (c < 128) fputc(c, f); else fprintf(f, "\\u%d?", c < 32768 ? (int)c : (int)c - 65536); }
+        else if (format == 'p') { if (c == '(' || c == ')' || c == '\\') fprintf(f, "\\%c", c); else if (c < 32) fputc(' ', f); else if (c < 256) fputc(c, f); else fputc('?', f); }
+        else fwrite(start, 1, s - start, f);
+    }
+}
+/* A line of text: variables as "name: value", a row as its values between " | ", a heading as
+   its table name and field names. */
+static void putline(FILE *f, row *r, int heading, int format)
+{
+    entry *e;
+    if (r->variables) return;
+    if (heading && *r->table) { putescaped(f, r->table, format); fputs(": ", f); }
+    else if (*r->table) fputs("  ", f);
+    for (e = r->cells.first; e; e = e->next) { putescaped(f, heading ? e->name : e->value, format); if (e->next) fputs(" | ", f); }
+}
+static int sameheading(row *a, row *b)
+{
+    entry *x, *y;
+    if (!a || a->variables || strcmp(a->table, b->table) != 0) return 0;
+    for (x = a->cells.first, y = b->cells.first; x && y; x = x->next, y = y->next) if (strcmp(x->name, y->name) != 0) return 0;
+    return !x && !y;
+}
+
+static void writetext(FILE *f, printstate *p, int format)
+{
+    row *r, *prev = NULL; entry *e;
+    if (format == 'h') { fputs("<!DOCTYPE html>\n<html><head><meta charset=\"utf-8\"><title>", f); putescaped(f, p->title, 'h'); fputs("</title></head><body>\n", f); }
+    if (format == 'r') fputs("{\\rtf1\\ansi\\deff0{\\fonttbl{\\f0 Arial;}}\\f0\\fs20\n", f);
+    for (r = p->rows; r; prev = r, r = r->next) {
+        if (r->variables) {
+            for (e = r->cells.first; e; e = e->next) {
+                if (format == 'h') { fputs("<p>", f); putescaped(f, e->name, 'h'); fputs(": ", f); putescaped(f, e->value, 'h'); fputs("</p>\n", f); }
+                else if (format == 'c') { fputc('"', f); putescaped(f, e->name, 'c'); fputs("\";\"", f); putescaped(f, e->value, 'c'); fputs("\"\n", f); }
+                else { putescaped(f, e->name, format); fputs(": ", f); putescaped(f, e->value, format); fputs(format == 'r' ? "\\par\n" : "\n", f); }
+            }
+            continue;
+        }
+        if (format == 'h') {
+            if (!sameheading(prev, r)) {
+                if (prev && !prev->variables) fputs("</table>\n", f);
+                fputs("<table border=\"1\"><caption>", f); putescaped(f, r->table, 'h'); fputs("</caption><tr>", f);
+                for (e = r->cells.first; e; e = e->next) { fputs("<th>", f); putescaped(f, e->name, 'h'); fputs("</th>", f); }
+                fputs("</tr>\n", f);
+            }
+            fputs("<tr>", f);
+            for (e = r->cells.first; e; e = e->next) { fputs("<td>", f); putescaped(f, e->value, 'h'); fputs("</td>", f); }
+            fputs("</tr>\n", f);
+            if (!r->next) fputs("</table>\n", f);
+        } else if (format == 'c') {
+            if (!sameheading(prev, r)) {
+                for (e = r->cells.first; e; e = e->next) { fputc('"', f); putescaped(f, e->name, 'c'); fputc('"', f); if (e->next) fputc(';', f); }
+                fputc('\n', f);
+            }
+            for (e = r->cells.first; e; e = e->next) { fputc('"', f); putescaped(f, e->value, 'c'); fputc('"', f); if (e->next) fputc(';', f); }
+            fputc('\n', f);
+        } else {
+            if (!sameheading(prev, r)) { putline(f, r, 1, format); fputs(format == 'r' ? "\\par\n" : "\n", f); }
+            putline(f, r, 0, format); fputs(format == 'r' ? "\\par\n" : "\n", f);
+        }
+    }
+    if (format == 'h') fputs("</body></html>\n", f);
+    if (format == 'r') fputs("}\n", f);
+}
+
+/* A PDF of text pages (Helvetica, WinAnsi: the Latin-1 characters as their bytes), fifty lines a page. */
+#define PDFLINES 50
+static void writepdf(FILE *f, printstate *p)
+{
+    FILE *t = tmpfile(); char *text = NULL; long size, *offsets; int lines = 0, pages, i, objects;
+    row *r, *prev = NULL; entry *e; char *line, *next;
+    for (r = p->rows; r; prev = r, r = r->next) {
+        if (r->variables) { for (e = r->cells.first; e; e = e->next) { putescaped(t, e->name, 'p'); fputs(": ", t); putescaped(t, e->value, 'p'); fputc('\n', t); } continue; }
+        if (!sameheading(prev, r)) { putline(t, r, 1, 'p'); fputc('\n', t); }
+        putline(t, r, 0, 'p'); fputc('\n', t);
+    }
+    size = ftell(t); rewind(t);
+    text = calloc(size + 1, 1);
+    if (fread(text, 1, size, t) != (size_t)size) size = 0;
+    text[size] = 0; fclose(t);
+    for (line = text; *line; line++) if (*line == '\n') lines++;
+    pages = lines / PDFLINES + 1;
+    objects = 3 + 2 * pages;
+    offsets = calloc(objects + 1, sizeof(long));
+    fputs("%PDF-1.4\n", f);
+    offsets[1] = ftell(f); fputs("1 0 obj << /Type /Catalog /Pages 2 0 R >> endobj\n", f);
+    offsets[2] = ftell(f); fprintf(f, "2 0 obj << /Type /Pages /Count %d /Kids [", pages);
+    for (i = 0; i < pages; i++) fprintf(f, " %d 0 R", 4 + 2 * i);
+    fputs(" ] >> endobj\n", f);
+    offsets[3] = ftell(f); fputs("3 0 obj << /Type /Font /Subtype /Type1 /BaseFont /Helvetica /Encoding /WinAnsiEncoding >> endobj\n", f);
+    line = text;
+    for (i = 0; i < pages; i++) {
+        FILE *c = tmpfile(); long length; int n; char *stream;
+        fputs("BT /F1 10 Tf 14 TL 40 800 Td\n", c);
+        for (n = 0; n < PDFLINES && *line; n++, line = next + 1) {
+            next = strchr(line, '\n'); *next = 0;
+            fprintf(c, "(%s) Tj T*\n", line);
+        }
+        fputs("ET\n", c);
+        length = ftell(c); rewind(c);
+        stream = malloc(length + 1);
+        if (fread(stream, 1, length, c) != (size_t)length) length = 0;
+        fclose(c);
+        offsets[4 + 2 * i] = ftell(f);
+        fprintf(f, "%d 0 obj << /Type /Page /Parent 2 0 R /MediaBox [0 0 595 842] /Resources << /Font << /F1 3 0 R >> >> /Contents %d 0 R >> endobj\n", 4 + 2 * i, 5 + 2 * i);
+        offsets[5 + 2 * i] = ftell(f);
+        fprintf(f, "%d 0 obj << /Length %ld >> stream\n", 5 + 2 * i, length);
+        fwrite(stream, 1, length, f);
+        fputs("endstream endobj\n", f);
+        free(stream);
+    }
+    size = ftell(f);
+    fprintf(f, "xref\n0 %d\n0000000000 65535 f \n", objects + 1);
+    for (i = 1; i <= objects; i++) fprintf(f, "%010ld 00000 n \n", offsets[i]);
+    fprintf(f, "trailer << /Size %d /Root 1 0 R >>\nstartxref\n%ld\n%%%%EOF\n", objects + 1, size);
+    free(offsets); free(text);
+}
+
+static int printstop(int h, int write)
+{
+    job *j = getjob(h); printstate *p; char *path; FILE *f; int result = 0;
+    entry *target;
+    if (!j) return ERR_BAD_HANDLE;
+    p = &prints[h - 1];
+    if (!p->printing) return 0;
+    if (write) {
+        if (!(path = destination(j))) result = ERR_PARAMETER;
+        else if (!(f = fopen(path, "wb"))) result = ERR_CREATE_FILE;
+        else {
+            target = list_findkey(&j->printoptionstrings, PRNOPTSTR_EXPORT);
+            if (endswith(path, ".pdf") || (target && target->value && endswith(target->value, "PDF"))) writepdf(f, p);
+            else if (endswith(path, ".htm") || endswith(path, ".html")) writetext(f, p, 'h');
+            else if (endswith(path, ".csv")) writetext(f, p, 'c');
+            else if (endswith(path, ".rtf")) writetext(f, p, 'r');
+            else writetext(f, p, 't');
+            fclose(f);
+        }
+        free(path);
+    }
+    clearrows(p);
+    return result;
+}
+
 /* ---- printing: there is no printer ---- */
 static int noprinter(int h) { return getjob(h) ? ERR_NO_PRINTER : ERR_BAD_HANDLE; }
 static int nodesigner(int h) { return getjob(h) ? ERR_NO_DESIGNER : ERR_BAD_HANDLE; }
 static int accept(int h) { return getjob(h) ? 0 : ERR_BAD_HANDLE; }
 
-int LlPrintStartA(int j, int t, const char *n, int o, int d) { return noprinter(j); }
-int LlPrintWithBoxStartA(int j, int t, const char *n, int o, int b, void *w, const char *title) { return noprinter(j); }
-int LlPrint(int j) { return noprinter(j); }
-int LlPrintFields(int j) { return noprinter(j); }
-int LlPrintFieldsEnd(int j) { return noprinter(j); }
-int LlPrintAbort(int j) { return accept(j); }
-int LlPrintEnd(int j, int pages) { return accept(j); }
+int LlPrintStartA(int j, int t, const char *n, int o, int d) { return printstart(j, n, o); }
+int LlPrintWithBoxStartA(int j, int t, const char *n, int o, int b, void *w, const char *title) { return printstart(j, n, o); }
+int LlPrint(int j) { return printpage(j); }
+int LlPrintFields(int j) { return printfields(j); }
+int LlPrintFieldsEnd(int j) { return printfieldsend(j); }
+int LlPrintAbort(int j) { return printstop(j, 0); }
+int LlPrintEnd(int j, int pages) { return printstop(j, 1); }
 int LlPrintCheckLineFit(int j) { return 1; }
 int LlPrintGetCurrentPage(int j) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
 int LlPrintGetItemsPerPage(int j) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
 int LlPrintGetItemsPerTable(int j) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
 int LlPrintGetRemainingItemsPerTableA(int j, const char *f) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
 int LlPrintGetRemainingSpacePerTableA(int j, const char *f, int d) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
-int LlPrintGetPrinterInfoA(int j, char *prn, int nprn, char *port, int nport) { return noprinter(j); }
+int LlPrintGetPrinterInfoA(int j, char *prn, int nprn, char *port, int nport) { return printerinfo(j, prn, nprn, port, nport); }
 int LlPrintOptionsDialogA(int j, void *w, const char *t) { return noprinter(j); }
 int LlPrintOptionsDialogTitleA(int j, void *w, const char *title, const char *t) { return noprinter(j); }
 int LlPrintSelectOffsetEx(int j, void *w) { return noprinter(j); }
@@ -403,10 +782,10 @@ int LlPrintResetObjectStates(int j) { return accept(j); }
 int LlPrintResetProjectState(int j) { return accept(j); }
 int LlPrintDeclareChartRow(int j, int f) { return accept(j); }
 int LlPrintGetChartObjectCount(int j, int t) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
-int LlPrintDbGetCurrentTableA(int j, char *b, int s, int c) { return getjob(j) ? copyout("", b, s) : ERR_BAD_HANDLE; }
-int LlPrintDbGetCurrentTableRelationA(int j, char *b, int s) { return getjob(j) ? copyout("", b, s) : ERR_BAD_HANDLE; }
+int LlPrintDbGetCurrentTableA(int j, char *b, int s, int c) { return getjob(j) ? copyout(currenttable(j, 0), b, s) : ERR_BAD_HANDLE; }
+int LlPrintDbGetCurrentTableRelationA(int j, char *b, int s) { return getjob(j) ? copyout(currenttable(j, 1), b, s) : ERR_BAD_HANDLE; }
 int LlPrintDbGetCurrentTableSortOrderA(int j, char *b, int s) { return getjob(j) ? copyout("", b, s) : ERR_BAD_HANDLE; }
-int LlPrintDbGetRootTableCount(int j) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
+int LlPrintDbGetRootTableCount(int j) { return getjob(j) ? roottables(j, NULL) : ERR_BAD_HANDLE; }
 int LlSetPrinterInPrinterFileW(int j, int t, const uint16_t *n, int p, const uint16_t *prn, int dm) { return noprinter(j); }
 int LlGetPrinterFromPrinterFileW(int j, int t, const uint16_t *n, int p, uint16_t *prn, int *nprn, void *dm, int *ndm)
 {
@@ -463,8 +842,8 @@ int LlExprEvaluateVar(int j, int e, void *var, int r) { return getjob(j) ? ERR_E
 /* ---- sort orders, tables, parameters ---- */
 int LlDefineSortOrderStart(int h) { job *j = getjob(h); if (!j) return ERR_BAD_HANDLE; list_clear(&j->sortorders); return 0; }
 int LlDefineSortOrderA(int h, const char *id, const char *text) { job *j = getjob(h); if (!j) return ERR_BAD_HANDLE; list_set(&j->sortorders, id, text, 0); return 0; }
-int LlDbAddTableA(int h, const char *id, const char *display) { job *j = getjob(h); if (!j) return ERR_BAD_HANDLE; if (!id) { list_clear(&j->tables); return 0; } list_set(&j->tables, id, display, 0); return 0; }
-int LlDbAddTableRelationA(int h, const char *t, const char *p, const char *r, const char *d) { return accept(h); }
+int LlDbAddTableA(int h, const char *id, const char *display) { job *j = getjob(h); if (!j) return ERR_BAD_HANDLE; if (!id) { list_clear(&j->tables); clearrelations(h); return 0; } list_set(&j->tables, id, display, 0); return 0; }
+int LlDbAddTableRelationA(int h, const char *t, const char *p, const char *r, const char *d) { return addrelation(h, t, p, r); }
 int LlDbAddTableSortOrderA(int h, const char *t, const char *s, const char *d) { return accept(h); }
 int LlDbSetMasterTableA(int h, const char *t) { return accept(h); }
 

@@ -4,6 +4,7 @@
  * numbers of named window messages: the same name (compared without regard to case, like
  * Windows) gets the same number, in the range 0xC000..0xFFFF that Windows uses for them; 0 when
  * the name is empty or the range is used up. The names live as long as the process.
+ * GetActiveWindow answers that the thread has no active Win32 window.
  */
 #include <stdlib.h>
 #include <string.h>
@@ -34,4 +35,11 @@ int RegisterWindowMessage(const char *lpString)
 int RegisterWindowMessageA(const char *lpString)
 {
     return RegisterWindowMessage(lpString);
+}
+
+/* The calling thread's active window: the program's forms are Mono's, not Win32 windows, so there
+   is none (NULL), which callers take as "no owner window". */
+void *GetActiveWindow(void)
+{
+    return NULL;
 }

@@ -1,65 +1,27 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.Remoting.Messaging;
-using System.Runtime.Remoting.Proxies;
+using System.Text;
+using System.Windows.Forms;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Collections;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyPlugIn;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PlugIns.Quantities.Export;
+using Torvolio.Tests;
 using Xunit;
-using Application = Torvolio.CyCore.Application;
+using CyApp = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.Quantities.Tests
 {
-    /// <summary>The start as Main runs it; the window (IMDIParent) takes every call and does nothing;
-    /// a new document as NewDocument makes it, made the active one as activating its view does.</summary>
-    class MainWindow : RealProxy
-    {
-        MainWindow() : base(typeof(IMDIParent)) { }
-
-        public override IMessage Invoke(IMessage msg)
-        {
-            var call = (IMethodCallMessage)msg;
-            Type t = ((MethodInfo)call.MethodBase).ReturnType;
-            return new ReturnMessage(t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null, null, 0, null, call);
-        }
-
-        static bool started;
-
-        public static BStory NewDocument()
-        {
-            if (!started)
-            {
-                started = true;
-                PrilaZo.GlobalConfig.Initialize();
-                PrilaZo.VersionResources.Initialize();
-                PrilaZo.IO.IOManager.Initialize();
-                PrilaZo.GlobalConfig.ReadExeConfigFile();
-                Application.Initialize();
-                Application.RegisterCoreBaseObjectTypes();
-                Application.RegisterCoreBaseProperties();
-                CyVisu.Public.SceneManager.StartupInitialize();
-                Application.MDIParent = (IMDIParent)new MainWindow().GetTransparentProxy();
-                AECManager.Initialize();
-            }
-            var doc = new Document();
-            Application.DocList.Add(doc);
-            doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);
-            doc.AddFoil(new BFoilShell(doc, new WorkingPlane("Shell")), true);
-            doc.DocUndoManager.Activate();
-            typeof(DocumentManager).GetMethod("OnDocumentCreated", BindingFlags.NonPublic | BindingFlags.Instance)
-                .Invoke(Application.DocManager, new object[] { new DocumentEventArgs(doc) });
-            typeof(Application).GetField("_activeDoc", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, doc);
-            return AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
-        }
-    }
-
     /// <summary>The apartment's WoflV page as the dialog fills it from its data and writes it back.</summary>
     class WoflVPage : ApartmentWoflVPropertiesPage
     {
@@ -68,32 +30,6 @@ namespace Torvolio.PlugIns.Quantities.Tests
 
     public class QuantitiesTests
     {
-        /// <summary>The host finds and creates the plug-in built into the program's plug-in folder (bin/PlugIns);
-        /// its Initialize refuses this host, whose application guid is not the one the plug-in asks for.</summary>
-        [Fact]
-        public void HostCreatesThePlugInWhoseHostCheckRefusesThisApplication()
-        {
-            MainWindow.NewDocument();
-            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            string plugIns = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "PlugIns");
-            File.Copy(Path.Combine(plugIns, "Torvolio.PlugIns.Quantities.dll"), Path.Combine(dir, "Torvolio.PlugIns.Quantities.dll"));
-            try
-            {
-                Application.PlugInHost.CollectPlugIns(dir);
-                PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(Quantities).FullName);
-                Assert.Equal("Quantities", data.PlugIn.Name);
-                Application.InitializePlugIns();
-                Assert.False(data.Initialized);
-                Assert.Contains(Application.PlugInHost.LoadErrors, m => m.EndsWith(new InvalidHostAppException().Message));
-            }
-            finally
-            {
-                Application.FinalizePlugIns();
-                Directory.Delete(dir, true);
-            }
-        }
-
         /// <summary>The apartment's WoflV page shows the enclosed flag of new WoflV data, writes the user's
         /// change back (the data is then kept: no longer new) and refuses data of another kind.</summary>
         [Fact]
@@ -117,28 +53,74 @@ namespace Torvolio.PlugIns.Quantities.Tests
             Assert.Equal(CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid, page.Update(false));
         }
 
-        /// <summary>The room book's entry of a 4 m x 5 m room lists its floor area with the formula and its area type.</summary>
-        [Fact]
-        public void RoomBookEntryOfARoomListsItsArea()
+        static void AddRoom(BStory story, string name, double width, double depth)
         {
-            BStory story = MainWindow.NewDocument();
             var contour = new Poly2(4, true);
             contour.Points.Add(new Vector2(0, 0));
-            contour.Points.Add(new Vector2(0, 5));
-            contour.Points.Add(new Vector2(4, 5));
-            contour.Points.Add(new Vector2(4, 0));
+            contour.Points.Add(new Vector2(0, depth));
+            contour.Points.Add(new Vector2(width, depth));
+            contour.Points.Add(new Vector2(width, 0));
             var room = new BRoom(story.Document, story, contour, new WallSegmentList());
+            room.Props.ObjectName = name;
             story.AddRoom(room, story.CurrentFoil, Document.UndoMode.None);
-            // the installed DIN 277 area type table names the room's area type
-            string entry = room.AreaProps.AreaTypeEntry;
-            AECManager.AecTables.SuppressPersistence = true;
-            AECManager.AecTables[entry.Substring(entry.IndexOf('\\') + 1), "LocalizedName"] = "Living room";
+        }
 
-            var info = new RoomInfo(room);
+        /// <summary>The export's dialogs as a user answers them: the room book's page without opening the file
+        /// afterwards, the save dialog in the given folder under the given name.</summary>
+        static Button Answer(Form form, string folder, string name)
+        {
+            List<Control> controls = ProgramWindow.AllControls(form).ToList();
+            CatalogListView files = controls.OfType<CatalogListView>().FirstOrDefault();
+            if (files != null)
+            {
+                files.CurrentPath = folder;
+                controls.OfType<AutoCompleteComboBox>().Single().Text = name;
+            }
+            foreach (CheckBox launch in controls.OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
+                launch.Checked = false;
+            return form.AcceptButton as Button ?? controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+        }
 
-            Assert.Equal(20.0, info.AreaFloor, 6);
-            Assert.False(string.IsNullOrEmpty(info.AreaFormulaFloor));
-            Assert.Equal("Living room", info.RoomType);
+        /// <summary>The DIN 277 room book of two rooms (4 m x 5 m and 2 m x 3 m, 2.80 m high) exported to PDF holds
+        /// each room with its area and volume, and the area and volume units.</summary>
+        [Fact]
+        public void RoomBookOfTwoRoomsIsExportedWithAreasAndVolumes()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                BStory story = AECManager.GetEnvironment(CyApp.ActiveDocument).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
+                AddRoom(story, "Kitchen", 4, 5);
+                AddRoom(story, "Bath", 2, 3);
+
+                // The plug-in refuses this host (its application guid is another), so it puts no menu entry in
+                // the window: the room book is started from the plug-in object the host created.
+                IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Quantities);
+                MethodInfo export = plugIn.GetType().GetMethod("ExportRoomBookDIN277", BindingFlags.NonPublic | BindingFlags.Static);
+                ProgramWindow.Answering(form => Answer(form, folder, "roombook.pdf"),
+                    () => export.Invoke(null, new object[] { CyApp.ActiveView, string.Empty }));
+            });
+            try
+            {
+                // a PDF of text pages, its Latin-1 characters as their bytes
+                string text = File.ReadAllText(Path.Combine(folder, "roombook.pdf"), Encoding.GetEncoding("ISO-8859-1"));
+                Assert.StartsWith("%PDF", text);
+                Assert.Contains("Area unit token: m\u00b2", text);
+                Assert.Contains("Volume unit token: m\u00b3", text);
+                string[] lines = text.Split('\n');
+                string kitchen = Assert.Single(lines, l => l.Contains("| Kitchen |"));
+                Assert.Contains("| 20 |", kitchen);
+                Assert.Contains("| 56 |", kitchen);
+                string bath = Assert.Single(lines, l => l.Contains("| Bath |"));
+                Assert.Contains("| 6 |", bath);
+                Assert.Contains("| 16.8 |", bath);
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
         }
     }
 }

@@ -681,6 +681,8 @@ namespace Torvolio.PrilaZo
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjectGroups"), PathLocation.Catalog); 
             IOManager.IORegistry[CyFileType.Pattern].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathPatterns", "Patterns"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.ReportTemplate].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathReportTemplates", "Templates"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
+            // the report writers and their settings look for the templates in the report register's first default path
+            IOManager.IORegistry[CyFileType.Report].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathReportTemplates", "Templates"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
 
             IOManager.IOCategories[FileTypeCategoryType.Backgrounds].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathBackgrounds", "Backgrounds"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IOCategories[FileTypeCategoryType.NormalMaps].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathNormalMaps", "NormalMaps"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
@@ -1023,9 +1025,11 @@ namespace Torvolio.PrilaZo
                             desc = new UnitDescription(0, "Radians", "arc", 1d, 4);
                             break;
                         case UnitType.Common:
+                        case UnitType.None:
                             desc = new UnitDescription(0, "None", "-", 1d, 0);
                             break;
                         case UnitType.Length:
+                        case UnitType.Metric:
                             desc = new UnitDescription(0, "Meter", "m", 1d, 3);
                             break;
                         case UnitType.Percentage:
@@ -1054,6 +1058,8 @@ namespace Torvolio.PrilaZo
                             desc = new UnitDescription(0, "None", "-", 1d, 3);
                             break;
                         case UnitType.Area:
+                        case UnitType.Surface:
+                        case UnitType.RoomArea:
                             desc = new UnitDescription(0, "SquareMeter", "m²", 1d, 2);
                             break;
                         case UnitType.Volume:

@@ -1,25 +1,32 @@
 namespace Torvolio.PrilaZo {
 	/// <summary>
 	/// The kinds of physical quantity the program shows with units. The values run from 0
-	/// without gaps: <see cref="GlobalConfig.Units"/> is indexed by them.
+	/// without gaps: <see cref="GlobalConfig.Units"/> is indexed by them. The callers read
+	/// Units[1] as lengths, [2] as angles, [10] as areas, [11] as volumes, [14] as currency and
+	/// [15] as energy (kWh); the kinds between follow the order of the units' default descriptions.
+	/// None, Metric, Surface and RoomArea are the names the quantities plug-ins use.
 	/// </summary>
 	public enum UnitType {
 		Common = 0,
-		Length,
-		Area,
-		Volume,
-		Angle,
-		Percentage,
-		Ratio,
-		Density,
-		WeightDensity,
-		ThermalConductivity,
-		ThermalCapacity,
-		Stress,
-		Power,
-		PeakPower,
-		Energy,
-		Currency,
-		Unknown
+		Length = 1,
+		Angle = 2,
+		Percentage = 3,
+		Density = 4,
+		WeightDensity = 5,
+		ThermalConductivity = 6,
+		ThermalCapacity = 7,
+		Stress = 8,
+		Ratio = 9,
+		Area = 10,
+		Volume = 11,
+		Power = 12,
+		PeakPower = 13,
+		Currency = 14,
+		Energy = 15,
+		Unknown = 16,
+		None = 17,
+		Metric = 18,
+		Surface = 19,
+		RoomArea = 20
 	}
 }

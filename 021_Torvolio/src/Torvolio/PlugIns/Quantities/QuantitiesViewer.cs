@@ -450,12 +450,12 @@ namespace Torvolio.PlugIns.Quantities
 
     private string GetMetricString(double metricValue)
     {
-      return FormatValue(UnitType.Length, metricValue);
+      return FormatValue(UnitType.Metric, metricValue);
     }
 
     private string GetAreaString(double areaValue)
     {
-      return FormatValue(UnitType.Area, areaValue);
+      return FormatValue(UnitType.Surface, areaValue);
     }
     private string GetVolumeString(double volumeValue)
     {
@@ -481,9 +481,9 @@ namespace Torvolio.PlugIns.Quantities
     {
       switch (metricUnitType)
       {
-        case UnitType.Length:
+        case UnitType.Metric:
           return "m";
-        case UnitType.Area:
+        case UnitType.Surface:
           return "m²";
         case UnitType.Volume:
           return "m³";

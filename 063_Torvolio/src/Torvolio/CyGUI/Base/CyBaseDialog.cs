@@ -208,6 +208,13 @@ namespace Torvolio.CyGUI.Base
 			// Handlers run before the check, so a FinishingDialog handler can set
 			// finishDialogArgs.Cancel to keep the dialog open. When finishDialogArgs is null,
 			// closing is never vetoed here.
+			// Mono closes a modal dialog as soon as the OK button sets its result, before the
+			// button's Click handler has run: the confirmation is taken from the result then.
+			if (finishDialogArgs != null && DialogResult == DialogResult.OK)
+			{
+				finishDialogArgs.Cancel = false;
+				finishDialogArgs.Result = DialogResult.OK;
+			}
 			OnFinishingDialog();
 			//
 			if (finishDialogArgs != null)

@@ -30,10 +30,10 @@ namespace Torvolio.PlugIns.QuantitySurvey
     public String Text => text;
     public String Content => content;
     /// <summary>
-    /// Yields an empty string for UnitType.Common, otherwise the token from the global unit table
+    /// Yields an empty string for UnitType.None, otherwise the token from the global unit table
     /// indexed by the enum value.
     /// </summary>
-    public String UnitType => unitType == Torvolio.PrilaZo.UnitType.Common
+    public String UnitType => unitType == Torvolio.PrilaZo.UnitType.None
       ? String.Empty
       : GlobalConfig.Units[(int)unitType].PresentationDescription.Token;
   }

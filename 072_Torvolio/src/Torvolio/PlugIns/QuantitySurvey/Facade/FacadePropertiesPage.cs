@@ -72,8 +72,8 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
                 fvFacade.Insert(itemsToInsert, true);
 
                 // Both areas use the room-area unit, with the unit appended to the number.
-                lblCalculatedFacadeArea.Text = Resources.Strings.strArea + ": " + TransformFormatStringWithUnit(data.FacadeArea, UnitType.Area, true);
-                lblCalculatedOpeningsArea.Text = Resources.Strings.strArea + ": " + TransformFormatStringWithUnit(data.OpeningsArea, UnitType.Area, true);
+                lblCalculatedFacadeArea.Text = Resources.Strings.strArea + ": " + TransformFormatStringWithUnit(data.FacadeArea, UnitType.RoomArea, true);
+                lblCalculatedOpeningsArea.Text = Resources.Strings.strArea + ": " + TransformFormatStringWithUnit(data.OpeningsArea, UnitType.RoomArea, true);
 
                 groupBox1.Text = Resources.Strings.strFacadeView + data.FacadeWallInfos.FacadeName;
             }
