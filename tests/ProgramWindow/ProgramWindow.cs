@@ -178,6 +178,20 @@ namespace Torvolio.Tests
             return answered;
         }
 
+        /// <summary>Answers a form as a user does: the program's file dialog shows the folder, gets the file name
+        /// typed in and is confirmed; any other form is confirmed with its accept button or its "OK" button.</summary>
+        public static Button Confirm(Form form, string folder = null, string fileName = null)
+        {
+            List<Control> controls = AllControls(form).ToList();
+            Torvolio.CyGUI.Controls.CatalogListView files = controls.OfType<Torvolio.CyGUI.Controls.CatalogListView>().FirstOrDefault();
+            if (files != null && fileName != null)
+            {
+                files.CurrentPath = folder;
+                controls.OfType<Torvolio.CyGUI.Controls.AutoCompleteComboBox>().Single().Text = fileName;
+            }
+            return form.AcceptButton as Button ?? controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+        }
+
         /// <summary>Feeds a point to the active document's current tool as the view does, through the tool's own
         /// input; returns the tool's result.</summary>
         public static Tool.Result Point(double x, double y, double z = 0)

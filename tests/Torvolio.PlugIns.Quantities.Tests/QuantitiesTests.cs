@@ -11,8 +11,6 @@ using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyPlugIn;
-using Torvolio.CyGUI;
-using Torvolio.CyGUI.Controls;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PlugIns.Quantities.Export;
@@ -65,22 +63,6 @@ namespace Torvolio.PlugIns.Quantities.Tests
             story.AddRoom(room, story.CurrentFoil, Document.UndoMode.None);
         }
 
-        /// <summary>The export's dialogs as a user answers them: the room book's page without opening the file
-        /// afterwards, the save dialog in the given folder under the given name.</summary>
-        static Button Answer(Form form, string folder, string name)
-        {
-            List<Control> controls = ProgramWindow.AllControls(form).ToList();
-            CatalogListView files = controls.OfType<CatalogListView>().FirstOrDefault();
-            if (files != null)
-            {
-                files.CurrentPath = folder;
-                controls.OfType<AutoCompleteComboBox>().Single().Text = name;
-            }
-            foreach (CheckBox launch in controls.OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
-                launch.Checked = false;
-            return form.AcceptButton as Button ?? controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
-        }
-
         /// <summary>The DIN 277 room book of two rooms (4 m x 5 m and 2 m x 3 m, 2.80 m high) exported to PDF holds
         /// each room with its area and volume, and the area and volume units.</summary>
         [Fact]
@@ -99,7 +81,13 @@ namespace Torvolio.PlugIns.Quantities.Tests
                 // the window: the room book is started from the plug-in object the host created.
                 IPlugIn plugIn = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is Quantities);
                 MethodInfo export = plugIn.GetType().GetMethod("ExportRoomBookDIN277", BindingFlags.NonPublic | BindingFlags.Static);
-                ProgramWindow.Answering(form => Answer(form, folder, "roombook.pdf"),
+                // The user leaves the file unopened after the export and saves it as roombook.pdf in the folder.
+                ProgramWindow.Answering(form =>
+                {
+                    foreach (CheckBox launch in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
+                        launch.Checked = false;
+                    return ProgramWindow.Confirm(form, folder, "roombook.pdf");
+                },
                     () => export.Invoke(null, new object[] { CyApp.ActiveView, string.Empty }));
             });
             try

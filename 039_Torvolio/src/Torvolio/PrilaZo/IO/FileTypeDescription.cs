@@ -18,7 +18,8 @@ namespace Torvolio.PrilaZo.IO
             }
 
             this.description = description;
-            this.extensions = extensions;
+            // Callers give extensions with and without their dot ("cys", ".pdf"); they are kept with it.
+            this.extensions = Array.ConvertAll(extensions, e => !string.IsNullOrEmpty(e) && e[0] != '.' && e[0] != '#' ? "." + e : e);
         }
 
         /// <summary>A file type with extensionCount empty extension slots, filled by the caller.</summary>
