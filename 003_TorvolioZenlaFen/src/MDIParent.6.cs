@@ -98,7 +98,9 @@ namespace Torvolio.ZenlaFen
                         childPopUpTool.SharedProps.CustomizerCaption = dataTool.ToolName;
                         childPopUpTool.ToolClick += OnToolClick;
                         toolbarsManager.Tools.Add(childPopUpTool);
-                        ((PopupMenuTool)mirrorTool).Tools.Add(childPopUpTool);
+                        // the ribbon mirror exists only where the tab has the tool's group
+                        if (mirrorTool != null)
+                            ((PopupMenuTool)mirrorTool).Tools.Add(childPopUpTool);
                     }
 
                     ToolBase childTool;

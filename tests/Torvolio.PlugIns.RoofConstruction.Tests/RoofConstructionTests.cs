@@ -1,9 +1,9 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.Remoting.Messaging;
-using System.Runtime.Remoting.Proxies;
+using System.Text;
 using System.Windows.Forms;
 using FenviVan.MelvaTix.Elements.Roof;
 using Torvolio.CaltaRa;
@@ -14,116 +14,114 @@ using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
 using Torvolio.CyNcStruct.Lib3D;
 using Torvolio.CyNcStruct.PartsList;
+using Torvolio.CyPlugIn;
 using Torvolio.CyRoof;
+using Torvolio.Tests;
 using Xunit;
-using Application = Torvolio.CyCore.Application;
+using CyApp = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.RoofConstruction.Tests
 {
-    /// <summary>The start as Main and the window run it, a new document as NewDocument makes it; the window
-    /// (IMDIParent) and the view the user draws in (IViewMapGeo) take every call and do nothing.</summary>
-    class Model : RealProxy
-    {
-        Model(Type type) : base(type) { }
-
-        public static T Of<T>() => (T)new Model(typeof(T)).GetTransparentProxy();
-
-        public override IMessage Invoke(IMessage msg)
-        {
-            var call = (IMethodCallMessage)msg;
-            Type t = ((MethodInfo)call.MethodBase).ReturnType;
-            return new ReturnMessage(t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null, null, 0, null, call);
-        }
-
-        public static BStory NewDocument()
-        {
-            PrilaZo.GlobalConfig.Initialize();
-            PrilaZo.VersionResources.Initialize();
-            PrilaZo.IO.IOManager.Initialize();
-            PrilaZo.GlobalConfig.ReadExeConfigFile();
-            Application.Initialize();
-            Application.RegisterCoreBaseObjectTypes();
-            Application.RegisterCoreBaseProperties();
-            CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = Model.Of<IMDIParent>();
-            AECManager.Initialize();
-            var doc = new Document();
-            Application.DocList.Add(doc);
-            doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);
-            doc.AddFoil(new BFoilShell(doc, new WorkingPlane("Shell")), true);
-            doc.DocUndoManager.Activate();
-            typeof(DocumentManager).GetMethod("OnDocumentCreated", BindingFlags.NonPublic | BindingFlags.Instance)
-                .Invoke(Application.DocManager, new object[] { new DocumentEventArgs(doc) });
-            return AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
-        }
-    }
-
     public class RoofConstructionTests
     {
-        static System.Collections.Generic.IEnumerable<Control> Flatten(Control c) =>
-            new[] { c }.Concat(c.Controls.Cast<Control>().SelectMany(Flatten));
-
-        /// <summary>The host finds and initializes the plug-in; its rectangle tool takes the corners of a
-        /// 10 m x 8 m plan, the roof dialog with the plug-in's pages is confirmed, and a roof of four sections
-        /// is inserted. It is hipped (equal pitches): its ridge is as long as the long side less the short side
-        /// (10 - 8 = 2), and its timber structure has one hip rafter per corner, all four alike, and a ridge
-        /// purlin.</summary>
-        [Fact]
-        public void RectangleToolInsertsAHippedRoofWithItsTimberStructure()
+        /// <summary>The plug-in object the host created.</summary>
+        static IPlugIn PlugIn
         {
-            BStory story = Model.NewDocument();
-            Document doc = story.Document;
-            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            File.Copy(typeof(RoofConstruction).Assembly.Location, Path.Combine(dir, "Torvolio.PlugIns.RoofConstruction.dll"));
-            Application.PlugInHost.CollectPlugIns(dir);
-            Application.InitializePlugIns();
-            PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(RoofConstruction).FullName);
-            Assert.True(data.Initialized, string.Join("|", Application.PlugInHost.LoadErrors));
+            get { return CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn).Single(p => p is RoofConstruction); }
+        }
 
-            var tool = new RoofToolRect(doc, story.CurrentFoil, "Roof", null, Tool.ExclusiveMode.Exclusive);
-            typeof(Tool).GetField("currentViewMap", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(tool, Model.Of<IViewMapGeo>());
-
+        /// <summary>A new document with a roof over a 10 m x 8 m plan, drawn with the plug-in's rectangle tool in
+        /// the 2D view, its roof dialog confirmed; returns the roof and the number of the plug-in's pages the
+        /// dialog showed.</summary>
+        static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, out int pages)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            Document doc = CyApp.ActiveDocument;
+            // The window gives the plug-in's roof tools (their kind) no button yet: the rectangle tool is started by
+            // the handler of its button, on the plug-in object the host created.
+            PlugIn.GetType().GetMethod("OnHowRoofRect", BindingFlags.NonPublic | BindingFlags.Static)
+                .Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+            Assert.IsType<RoofToolRect>(doc.ToolStack.Peek());
             BaseRoofShape roof = null;
-            int pages = 0;
             Document.InsertObjectsEventHandler inserted = (d, e) => roof = roof ?? e.Objects.OfType<BaseRoofShape>().FirstOrDefault();
             Document.InsertedObjects += inserted;
-            var timer = new Timer { Interval = 100 };
-            timer.Tick += (s, e) =>
-            {
-                Form dialog = System.Windows.Forms.Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal);
-                if (dialog == null) return;
-                timer.Stop();
-                pages = dialog.Controls.Cast<Control>().SelectMany(Flatten).Count(c => c.GetType().Assembly.GetName().Name == "Torvolio.PlugIns.RoofConstruction");
-                dialog.DialogResult = DialogResult.OK;
-            };
-            timer.Start();
+            int shown = 0;
             try
             {
-                tool.CurrentTransferPoint = new Vector3(0, 0, 0);
-                Assert.Equal(Tool.Result.GoOn, tool.TransferPoint());
-                tool.CurrentTransferPoint = new Vector3(10, 8, 0);
-                Assert.Equal(Tool.Result.Done, tool.TransferPoint());
+                Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
+                ProgramWindow.Answering(form =>
+                {
+                    shown = ProgramWindow.AllControls(form).Count(c => c.GetType().Assembly == typeof(RoofConstruction).Assembly);
+                    return ProgramWindow.Confirm(form);
+                }, () => Assert.Equal(Tool.Result.Done, ProgramWindow.Point(10, 8)));
             }
             finally
             {
-                timer.Stop();
                 Document.InsertedObjects -= inserted;
-                Directory.Delete(dir, true);
             }
+            pages = shown;
+            return roof;
+        }
 
-            Assert.True(pages > 0);
-            Assert.NotNull(roof);
-            Assert.Equal(4, roof.RoofProps.RoofSections.Count);
+        /// <summary>The rectangle tool takes the corners of a 10 m x 8 m plan, the roof dialog with the plug-in's
+        /// pages is confirmed, and a roof of four sections is inserted. It is hipped (equal pitches): its ridge is as
+        /// long as the long side less the short side (10 - 8 = 2), and its timber structure has one hip rafter per
+        /// corner, all four alike, and a ridge purlin.</summary>
+        [Fact]
+        public void RectangleToolInsertsAHippedRoofWithItsTimberStructure()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BaseRoofShape roof = DrawRoof(window, out int pages);
 
-            var parts = new TimberList(roof.CreateRoofStructureTree()).Create().Cast<TimberPart>().ToList();
-            var ridges = roof.Roof.GetRoofPolygons().Cast<CyRoofSurface>().SelectMany(f => f.GetEdges(true).Rays.Cast<RayXYZ>())
-                .Where(r => ((CyRoofEdge)r.Tag).Info.TypeID == CyRoofEdgeInfo.EDGE_Ridge).ToList();
-            Assert.NotEmpty(ridges);
-            Assert.All(ridges, r => Assert.Equal(2.0, r.Dir.Length, 6));
-            TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == 10019);
-            Assert.Equal(4, hips.Cnt);
-            Assert.Contains(parts, p => p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"));
+                Assert.True(pages > 0);
+                Assert.NotNull(roof);
+                Assert.Equal(4, roof.RoofProps.RoofSections.Count);
+
+                var parts = new TimberList(roof.CreateRoofStructureTree()).Create().Cast<TimberPart>().ToList();
+                var ridges = roof.Roof.GetRoofPolygons().Cast<CyRoofSurface>().SelectMany(f => f.GetEdges(true).Rays.Cast<RayXYZ>())
+                    .Where(r => ((CyRoofEdge)r.Tag).Info.TypeID == CyRoofEdgeInfo.EDGE_Ridge).ToList();
+                Assert.NotEmpty(ridges);
+                Assert.All(ridges, r => Assert.Equal(2.0, r.Dir.Length, 6));
+                TimberPart hips = Assert.Single(parts, p => p.NodeRef.Typ == 10019);
+                Assert.Equal(4, hips.Cnt);
+                Assert.Contains(parts, p => p.NodeRef.Name == Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"));
+            });
+        }
+
+        /// <summary>The timber list of a hipped roof, exported to PDF, lists the roof's beams: its ridge purlin and its
+        /// four hip rafters.</summary>
+        [Fact]
+        public void TimberListOfARoofExportsItsBeams()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    Assert.NotNull(DrawRoof(window, out int pages));
+                    // The window does not place the plug-in's menu entry yet: the command is started from the plug-in
+                    // object the host created. The user leaves the file unopened and saves it as timber.pdf.
+                    MethodInfo command = PlugIn.GetType().GetMethod("OnTimberListClick", BindingFlags.NonPublic | BindingFlags.Instance);
+                    ProgramWindow.Answering(form =>
+                    {
+                        foreach (CheckBox launch in ProgramWindow.AllControls(form).OfType<CheckBox>().Where(c => c.Name == "chk_LaunchApp"))
+                            launch.Checked = false;
+                        return ProgramWindow.Confirm(form, folder, "timber.pdf");
+                    }, () => command.Invoke(PlugIn, new object[] { CyApp.ActiveView, string.Empty }));
+                });
+
+                // the beams' rows: position | count | width | thickness | length | ... | name
+                string[] lines = File.ReadAllLines(Path.Combine(folder, "timber.pdf"), Encoding.GetEncoding("ISO-8859-1"));
+                Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 4 \| .*\| Hip rafter\) Tj T\*$", Assert.Single(lines, l => l.Contains("| Hip rafter)")));
+                Assert.Matches(@"^\(\s*\d+ \| \d+ \| \d+ \| 1 \| .*\| " + Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin") + @"\) Tj T\*$",
+                    Assert.Single(lines, l => l.Contains(Torvolio.CaltaRa.ResourceHelper.GetString("strRidgePurlin"))));
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
         }
     }
 }
