@@ -90,7 +90,6 @@ namespace Torvolio.Tests
         {
             // The start as MDIParent.Main runs it before it builds the window.
             Torvolio.PrilaZo.GlobalConfig.Initialize();
-            ProvideDataFiles();
             Torvolio.PrilaZo.VersionResources.Initialize();
             Torvolio.PrilaZo.IO.IOManager.Initialize();
             Torvolio.PrilaZo.GlobalConfig.ReadExeConfigFile();
@@ -119,32 +118,6 @@ namespace Torvolio.Tests
             Answering("OK", main.Show);
             System.Windows.Forms.Application.DoEvents();
             return main;
-        }
-
-        /// <summary>The program reads its data files beside its exe and in its culture folder
-        /// (Application.StartupPath), which here is the runner's: the program's own are copied there.</summary>
-        static void ProvideDataFiles()
-        {
-            string start = System.Windows.Forms.Application.StartupPath;
-            string culture = Path.Combine(ProgramFolder, Torvolio.PrilaZo.GlobalConfig.LanguageDefault);
-            IEnumerable<string[]> files = Directory.GetFiles(ProgramFolder, "*.ini").Select(f => new[] { f, Path.Combine(start, Path.GetFileName(f)) });
-            if (Directory.Exists(culture))
-                files = files.Concat(Directory.GetFiles(culture).Select(f => new[] { f, Path.Combine(Torvolio.PrilaZo.GlobalConfig.AppCulturePath, Path.GetFileName(f)) }));
-            foreach (string[] file in files)
-            {
-                try
-                {
-                    if (!File.Exists(file[1]) || File.GetLastWriteTimeUtc(file[1]) < File.GetLastWriteTimeUtc(file[0]))
-                    {
-                        Directory.CreateDirectory(Path.GetDirectoryName(file[1]));
-                        File.Copy(file[0], file[1], true);
-                    }
-                }
-                catch (IOException)
-                {
-                    // another test run copies the same file at the same time
-                }
-            }
         }
 
         /// <summary>Runs an action while a user answers every modal form that comes up (message boxes,

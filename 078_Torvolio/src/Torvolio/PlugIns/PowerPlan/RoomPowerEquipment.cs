@@ -687,9 +687,10 @@ namespace Torvolio.PlugIns.PowerPlan
 
          // A destination without properties gets a fresh copy. Otherwise the values are copied
          // into its existing instance, so other references to that instance see the change.
-         if (destination.powerSymbolProps == null)
+         if (destination.powerSymbolProps == null || powerSymbolProps == null)
          {
-            destination.powerSymbolProps = new PowerSymbolProperties(powerSymbolProps);
+            // equipment read from the power plan file has no symbol properties yet (the wizard gives them)
+            destination.powerSymbolProps = powerSymbolProps != null ? new PowerSymbolProperties(powerSymbolProps) : null;
          }
          else
          {

@@ -1150,8 +1150,12 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                 }
             }
             poly2.Closed = true;
-            poly2.RemoveDuplicates();
-            poly2.RemoveUnnecessaryPoints();
+            // a room with fewer than three wall faces keeps the empty polygon (the caller's fallback)
+            if (poly2.PointCount > 2)
+            {
+                poly2.RemoveDuplicates();
+                poly2.RemoveUnnecessaryPoints();
+            }
             return poly2;
         }
 
