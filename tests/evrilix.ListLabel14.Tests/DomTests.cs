@@ -59,7 +59,7 @@ namespace evrilix.ListLabel14.Tests
         {
             using (ListLabel ll = new ListLabel(LlLanguage.German))
             {
-                Assert.Throws<LL_NoPrinter_Exception>(() => ll.Print(null, LlProject.List, NewProjectFile(), false, LlPrintMode.Export,
+                Assert.Throws<LL_NoPrinter_Exception>(() => ll.Print(null, LlProject.List, NewProjectFile(), false, LlPrintMode.Preview,
                     LlBoxType.None, IntPtr.Zero, string.Empty, false, Path.GetTempPath()));
                 Assert.False(ll.Core.IsPrinting);
             }
