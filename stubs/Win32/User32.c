@@ -12,6 +12,7 @@
  * message finds no native window procedure here and gives 0. GetDC hands out a device context
  * of a window (of the screen for 0), ReleaseDC gives it back (1 when it was handed out for
  * that window, else 0).
+ * GetActiveWindow answers that the thread has no active Win32 window.
  */
 #include <stdlib.h>
 #include <string.h>
@@ -112,4 +113,9 @@ int ReleaseDC(void *hWnd, void *hDC)
     if (!dc || dc->hwnd != hWnd) return 0;
     free(dc);
     return 1;
+/* The calling thread's active window: the program's forms are Mono's, not Win32 windows, so there
+   is none (NULL), which callers take as "no owner window". */
+void *GetActiveWindow(void)
+{
+    return NULL;
 }
