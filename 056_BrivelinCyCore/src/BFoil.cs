@@ -310,6 +310,19 @@ namespace Torvolio.CyCore
 
 		public virtual FoilUpdateResult InitializeTransform(BaseObjectCollList objects, Document.UndoMode undoMode)
 		{
+			// The objects of this foil go into the document's open undo entry (moved, rotated,
+			// mirrored...), which keeps them by guid; the entry's data holds the change itself.
+			if (undoMode == Document.UndoMode.CreateItem && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
+			{
+				foreach (IBaseObject item in objects)
+				{
+					BaseObject baseObject = item as BaseObject;
+					if (baseObject != null && baseObject.Foil == this)
+					{
+						this.Document.DocUndoManager.AddElement(baseObject);
+					}
+				}
+			}
 			return this.BeginUpdate(objects);
 		}
 

@@ -1260,11 +1260,49 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// The outline of the object in a 2D view; null for objects without one.
+		/// The outline of the object in a 2D view (view manager coordinates): the chain of the lines
+		/// the view shows of it (without its selection handles), closed when it ends where it began; null when the view shows no
+		/// lines of it or they form no one chain.
 		/// </summary>
 		public virtual Poly2 GetPoly2D(ViewMan2D viewMan)
 		{
-			return null;
+			if (viewMan == null || !viewMan.ObjectV2DDictionary.ContainsKey(this))
+			{
+				return null;
+			}
+
+			Poly2 outline = new Poly2();
+			foreach (V2D.V2DObject v2dObject in viewMan.ObjectV2DDictionary[this])
+			{
+				// the handles and marks shown while the object is selected are no part of it
+				if (v2dObject is V2D.V2DDragPoint || v2dObject.DrawSelectedOnly)
+				{
+					continue;
+				}
+				foreach (Line2 line in v2dObject.GetLines())
+				{
+					if (outline.Points.Count == 0)
+					{
+						outline.Points.Add(new Vector2(line.p1));
+					}
+					else if (!outline.Points[outline.Points.Count - 1].GetDistanceTo(line.p1).NearZero())
+					{
+						return null;
+					}
+					outline.Points.Add(new Vector2(line.p2));
+				}
+			}
+
+			if (outline.Points.Count < 2)
+			{
+				return null;
+			}
+			if (outline.Points.Count > 3 && outline.Points[0].GetDistanceTo(outline.Points[outline.Points.Count - 1]).NearZero())
+			{
+				outline.Points.RemoveAt(outline.Points.Count - 1);
+				outline.Closed = true;
+			}
+			return outline;
 		}
 
 		public virtual ISceneNode GetVisualizationObject()

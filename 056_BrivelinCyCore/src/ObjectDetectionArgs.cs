@@ -107,8 +107,9 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// Whether the object is one searched for: on the foil (when one is given) and of one of the
-		/// kinds (when any are given).
+		/// Whether the object is one searched for: on the foil (when one is given; objects that
+		/// belong to the view itself, drawn only there, are always on hand) and of one of the kinds
+		/// (when any are given).
 		/// </summary>
 		public bool Matches(IBaseObject baseObject)
 		{
@@ -117,7 +118,8 @@ namespace Torvolio.CyCore
 				return false;
 			}
 
-			if (this.ActiveFoil != null && baseObject.Foil != this.ActiveFoil)
+			BaseObject viewObject = baseObject as BaseObject;
+			if (this.ActiveFoil != null && baseObject.Foil != this.ActiveFoil && (viewObject == null || !viewObject.IsViewSpecific))
 			{
 				return false;
 			}

@@ -72,6 +72,9 @@ namespace Torvolio.ZenlaFen
 			}
 			
 			SetViewMap( vm2D );
+			// The view map holds a single click back with the form timer (to tell it from a
+			// double click) and takes it at the timer's tick.
+			FormTimer.Tick += new System.EventHandler( this.OnView2DFormTimer );
 
 			string viewName = ResourceHelper.GetString( "strView2DTitle" );
 			// Title is the document name, the separator and the localized view name.
@@ -161,6 +164,76 @@ namespace Torvolio.ZenlaFen
 			if ( viewMap != null )
 			{
 				viewMap.OnSizeChanged( sender, e );
+			}
+		}
+
+		void OnView2DMouseDown( Object sender, MouseEventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				viewMap.OnMouseDown( sender, e );
+			}
+		}
+
+		void OnView2DMouseMove( Object sender, MouseEventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				viewMap.OnMouseMove( sender, e );
+			}
+		}
+
+		void OnView2DMouseUp( Object sender, MouseEventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				// The view map and the running tool fill the menu of a right click; the view shows it.
+				ContextMenu contextMenu = e.Button == MouseButtons.Right ? new ContextMenu() : null;
+				viewMap.OnMouseUp( sender, e, contextMenu );
+				if ( contextMenu != null && contextMenu.MenuItems.Count > 0 )
+				{
+					contextMenu.Show( this, new Point( e.X, e.Y ) );
+				}
+			}
+		}
+
+		void OnView2DMouseWheel( Object sender, MouseEventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				viewMap.OnMouseWheel( sender, e );
+			}
+		}
+
+		void OnView2DMouseEnter( Object sender, System.EventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				viewMap.OnMouseEnter( sender, e );
+			}
+		}
+
+		void OnView2DMouseLeave( Object sender, System.EventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				viewMap.OnMouseLeave( sender, e );
+			}
+		}
+
+		void OnView2DDoubleClick( Object sender, System.EventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				viewMap.OnDoubleClick( sender, e );
+			}
+		}
+
+		void OnView2DFormTimer( Object sender, System.EventArgs e )
+		{
+			if ( viewMap != null )
+			{
+				viewMap.OnFormTimer( sender, e );
 			}
 		}
 
@@ -345,6 +418,13 @@ namespace Torvolio.ZenlaFen
 			this.KeyDown += new System.Windows.Forms.KeyEventHandler(OnView2DKeyDown);
 			this.KeyUp += new System.Windows.Forms.KeyEventHandler(OnView2DKeyUp);
 			this.Move += new System.EventHandler(this.OnView2DMove);
+			this.MouseDown += new System.Windows.Forms.MouseEventHandler(this.OnView2DMouseDown);
+			this.MouseMove += new System.Windows.Forms.MouseEventHandler(this.OnView2DMouseMove);
+			this.MouseUp += new System.Windows.Forms.MouseEventHandler(this.OnView2DMouseUp);
+			this.MouseWheel += new System.Windows.Forms.MouseEventHandler(this.OnView2DMouseWheel);
+			this.MouseEnter += new System.EventHandler(this.OnView2DMouseEnter);
+			this.MouseLeave += new System.EventHandler(this.OnView2DMouseLeave);
+			this.DoubleClick += new System.EventHandler(this.OnView2DDoubleClick);
 			this.ResumeLayout( false );
 
 		}

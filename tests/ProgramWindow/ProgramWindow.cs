@@ -70,6 +70,16 @@ namespace Torvolio.Tests
                         ui.Start();
                         if (!ready.WaitOne(300000))
                             startFailure = new TimeoutException("the main window did not come up");
+                        // At the end of the run the window's thread leaves its message loop: waiting there for
+                        // window messages it could not be stopped.
+                        AppDomain.CurrentDomain.DomainUnload += (sender, e) =>
+                        {
+                            if (window != null && window.IsHandleCreated)
+                                window.Invoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
+                            ui.Join(10000);
+                        };
+
+
                     }
                     if (startFailure != null)
                         throw new Exception("the main window failed to start", startFailure);
@@ -154,6 +164,44 @@ namespace Torvolio.Tests
             Tool.Result result = tool.TransferPoint();
             tool.HandleToolResult(result);
             return result;
+        }
+
+        /// <summary>A user's mouse on a control: a button pressed, the mouse moved (with the buttons held) or
+        /// a button released at (x, y) of its client area, raised as the window system raises it.</summary>
+        public static void Mouse(Control control, string what, int x, int y, MouseButtons button = MouseButtons.Left)
+        {
+            System.Reflection.MethodInfo raise = typeof(Control).GetMethod("On" + what,
+                System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new[] { typeof(MouseEventArgs) }, null);
+            raise.Invoke(control, new object[] { new MouseEventArgs(button, what == "MouseMove" ? 0 : 1, x, y, 0) });
+        }
+
+        /// <summary>A key pressed and released on a control, as the window system raises it (dialog keys such as
+        /// Escape first pass the control's ProcessDialogKey).</summary>
+        public static void Key(Control control, Keys key)
+        {
+            System.Reflection.BindingFlags flags = System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic;
+            bool handled = (bool)typeof(Control).GetMethod("ProcessDialogKey", flags).Invoke(control, new object[] { key });
+            if (!handled)
+                typeof(Control).GetMethod("OnKeyDown", flags).Invoke(control, new object[] { new KeyEventArgs(key) });
+            typeof(Control).GetMethod("OnKeyUp", flags).Invoke(control, new object[] { new KeyEventArgs(key) });
+        }
+
+        /// <summary>A click: the button pressed and released at (x, y).</summary>
+        public static void Click(Control control, int x, int y, MouseButtons button = MouseButtons.Left)
+        {
+            Mouse(control, "MouseDown", x, y, button);
+            Mouse(control, "MouseUp", x, y, button);
+        }
+
+        /// <summary>Lets the window run its messages and timers for a while, as a user waits.</summary>
+        public static void Wait(int milliseconds)
+        {
+            DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
+            while (DateTime.Now < end)
+            {
+                System.Windows.Forms.Application.DoEvents();
+                Thread.Sleep(10);
+            }
         }
 
         /// <summary>Every control below a parent, depth first.</summary>

@@ -1,98 +1,106 @@
 using System;
-using System.IO;
+using System.Collections.Generic;
+using System.Drawing;
 using System.Linq;
-using System.Reflection;
-using System.Runtime.Remoting.Messaging;
-using System.Runtime.Remoting.Proxies;
+using System.Windows.Forms;
+using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics2D;
-using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Text;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
 using Xunit;
-using Application = Torvolio.CyCore.Application;
+using CyApp = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.Graphics2D.Tests
 {
-    /// <summary>The main window (IMDIParent), the view the user clicks in (IView) and its view map take every
-    /// call; a call the answer function knows gets its value, any other call does nothing.</summary>
-    class Stand : RealProxy
-    {
-        readonly Func<IMethodCallMessage, object> answer;
-
-        Stand(Type type, Func<IMethodCallMessage, object> answer) : base(type) { this.answer = answer; }
-
-        public static T Of<T>(Func<IMethodCallMessage, object> answer = null) => (T)new Stand(typeof(T), answer).GetTransparentProxy();
-
-        public override IMessage Invoke(IMessage msg)
-        {
-            var call = (IMethodCallMessage)msg;
-            Type t = ((MethodInfo)call.MethodBase).ReturnType;
-            object value = answer?.Invoke(call) ?? (t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null);
-            return new ReturnMessage(value, null, 0, null, call);
-        }
-    }
-
+    /// <summary>Drawing and editing in the 2D view of a new document, in the program's window.</summary>
     public class Graphics2DTests
     {
-        /// <summary>The host finds and initializes the plug-in from the plug-in folder; the line entry of the
-        /// category it adds starts its line tool in the clicked view, and two points insert a 5 m line into
-        /// the view's foil.</summary>
-        [Fact]
-        public void LineEntryOfTheCategoryInsertsALineIntoTheFoil()
+        /// <summary>File/New, then the tool of the 2D graphics category with the given caption.</summary>
+        static View2D NewDocumentWithTool(MDIParent window, string caption)
         {
-            CategoryToolsData category = null;
-            PrilaZo.GlobalConfig.Initialize();
-            PrilaZo.VersionResources.Initialize();
-            PrilaZo.IO.IOManager.Initialize();
-            PrilaZo.GlobalConfig.ReadExeConfigFile();
-            Application.Initialize();
-            Application.RegisterCoreBaseObjectTypes();
-            Application.RegisterCoreBaseProperties();
-            CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = Stand.Of<IMDIParent>(call =>
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            System.Windows.Forms.Application.DoEvents();
+            View2D view = window.MdiChildren.OfType<View2D>().Single(v => v.Document == CyApp.ActiveDocument);
+            if (caption != null)
+                StartTool(window, caption);
+            return view;
+        }
+
+        static void StartTool(MDIParent window, string caption)
+        {
+            UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+            window.InvokeToolClickEvent(toolbars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
+            window.InvokeToolClickEvent(toolbars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == caption).Key);
+        }
+
+        /// <summary>The objects of a type in the view's foils (the drawing foil and the view's own).</summary>
+        static List<T> Drawn<T>(View2D view)
+        {
+            return view.ActiveFoil.BaseObjectList.Cast<object>().Concat(view.ViewMap.ViewFoil.BaseObjectList.Cast<object>())
+                .OfType<T>().Distinct().ToList();
+        }
+
+        /// <summary>The mouse moved to a pixel and clicked there, as a user draws.</summary>
+        static void ClickAt(View2D view, Point p)
+        {
+            ProgramWindow.Mouse(view, "MouseMove", p.X, p.Y, MouseButtons.None);
+            ProgramWindow.Click(view, p.X, p.Y);
+        }
+
+        static void AssertNear(Vector3 expected, Vector3 actual)
+        {
+            Assert.True(expected.GetDistanceTo(actual) < 1e-6, "expected " + expected + ", got " + actual);
+        }
+
+        /// <summary>Two lines drawn by clicks in the view; a click on one selects it (after the double-click
+        /// time), and dragging it with the mouse moves that line only.</summary>
+        [Fact]
+        public void LinesDrawnByClicksAreSelectedByAClickAndDragged()
+        {
+            ProgramWindow.Run(window =>
             {
-                if (call.MethodName == "CategoryAddTools") category = (CategoryToolsData)call.Args[0];
-                return null;
+                View2D view = NewDocumentWithTool(window, "Line");
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickAt(view, new Point(100, 100));
+                ClickAt(view, new Point(300, 100));
+                ClickAt(view, new Point(100, 300));
+                ClickAt(view, new Point(300, 300));
+                List<BaseLine> lines = Drawn<BaseLine>(view);
+                Assert.Equal(2, lines.Count);
+                BaseLine upper = lines.Single(l => map.WCtoDC(l.StartPoint).Y == 100);
+                BaseLine lower = lines.Single(l => l != upper);
+                AssertNear(map.DCtoWC(new Point(300, 100)), upper.EndPoint);
+                Assert.IsType<LineTool>(CyApp.ActiveDocument.ToolStack.Peek());
+
+                // Escape ends the line tool. A click on the upper line selects an object under the cursor once
+                // the click is known to be no double click; the detail's area lies there too, and a second
+                // click on the same spot steps on to the next object there.
+                ProgramWindow.Key(view, Keys.Escape);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+                for (int click = 0; click < 2 && !CyApp.ActiveDocument.SelectedObjects.Contains(upper); click++)
+                {
+                    ClickAt(view, new Point(150, 100));
+                    ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                    Assert.Equal(1, CyApp.ActiveDocument.SelectedObjects.Count);
+                }
+                Assert.Equal(new IBaseObject[] { upper }, CyApp.ActiveDocument.SelectedObjects.Cast<IBaseObject>().ToArray());
+
+                // Pressed on the selected line, moved (a drag starts while the mouse is still on it) 40 pixels
+                // down and released: the line moves along.
+                Vector3 start = new Vector3(upper.StartPoint), lowerStart = new Vector3(lower.StartPoint);
+                ProgramWindow.Mouse(view, "MouseDown", 150, 100);
+                ProgramWindow.Mouse(view, "MouseMove", 150, 103);
+                ProgramWindow.Mouse(view, "MouseMove", 150, 140);
+                ProgramWindow.Mouse(view, "MouseUp", 150, 140);
+                AssertNear(start + (map.DCtoWC(new Point(150, 140)) - map.DCtoWC(new Point(150, 100))), upper.StartPoint);
+                AssertNear(lowerStart, lower.StartPoint);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
             });
-            var doc = new Document();
-            Application.DocList.Add(doc);
-            BFoil foil = new BFoilInternal(doc, "Work", new WorkingPlane("Work"));
-            doc.AddFoil(foil, true);
-            doc.DocUndoManager.Activate();
-
-            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            File.Copy(typeof(Graphics2D).Assembly.Location, Path.Combine(dir, "Torvolio.PlugIns.Graphics2D.dll"));
-            try
-            {
-                Application.PlugInHost.CollectPlugIns(dir);
-                Application.InitializePlugIns();
-                PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(Graphics2D).FullName);
-                Assert.True(data.Initialized, string.Join("|", Application.PlugInHost.LoadErrors));
-                Assert.Equal("2D Graphics", data.PlugIn.Name);
-            }
-            finally
-            {
-                Directory.Delete(dir, true);
-            }
-
-            Guid lineId = ResourceHelper.GetGuid("LineHow1");
-            ToolsData line = category.CategoryTools.Cast<ToolsData>().SelectMany(t => t.SubOrHowTools.Cast<ToolsData>()).Single(t => t.ToolID == lineId);
-            IView view = Stand.Of<IView>(call =>
-                call.MethodName == "get_IsGraphicView" ? true : call.MethodName == "get_Document" ? doc : call.MethodName == "get_ActiveFoil" ? (object)foil : null);
-            line.ToolClickHandler(view, lineId);
-
-            Tool tool = doc.ToolStack.Peek();
-            Assert.IsType<LineTool>(tool);
-            typeof(Tool).GetField("startViewMap", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(tool, Stand.Of<IViewMapGeo>());
-            MethodInfo transferPoint = typeof(LineTool).GetMethod("TransferPoint", BindingFlags.NonPublic | BindingFlags.Instance);
-            transferPoint.Invoke(tool, new object[] { new Vector3(1, 2, 0) });
-            transferPoint.Invoke(tool, new object[] { new Vector3(4, 6, 0) });
-
-            BaseLine inserted = foil.BaseObjectList.OfType<BaseLine>().Single();
-            Assert.Equal(5.0, inserted.StartPoint.GetDistanceTo(inserted.EndPoint), 6);
-            Assert.Equal(0, ((LineTool)tool).Count);
         }
     }
 }

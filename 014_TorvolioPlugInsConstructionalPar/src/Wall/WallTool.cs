@@ -182,9 +182,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // Half-timbered, lightweight and circular walls take no part in parallel placement,
             // the frozen numeric input or wall creation here; the base result is passed straight
             // back.
-            if (wallProps.WallType == WallType.LightWeight ||
+            if (wallProps.WallType == WallType.Half_Timbered ||
                 wallProps.WallType == WallType.LightWeight ||
-                wallProps.WallType == WallType.Outer)
+                wallProps.WallType == WallType.Circular)
 			{
 				return toolResult;
 			}

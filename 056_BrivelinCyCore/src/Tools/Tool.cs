@@ -856,14 +856,15 @@ namespace Torvolio.CyCore.Tools
 
 		/// <summary>
 		/// Takes this tool off the document's tool stack when a result that did not come through
-		/// the stack (e.g. a point typed in an options control) ends it.
+		/// the stack (e.g. a point typed in an options control) ends it, as the stack does with the
+		/// answer to a clicked point.
 		/// </summary>
 		public void HandleToolResult(Result result)
 		{
 			ToolStack toolStack = document.ToolStack;
 			if (toolStack != null && result != Result.GoOn)
 			{
-				toolStack.Pop(result);
+				toolStack.HandlePoint(this, result);
 			}
 		}
 

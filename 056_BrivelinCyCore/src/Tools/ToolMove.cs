@@ -120,6 +120,20 @@ namespace Torvolio.CyCore.Tools
 
 		#endregion
 
+		/// <summary>
+		/// Dragging: the view starts this tool once the pressed mouse has moved off its spot, and the
+		/// move starts at the point where that happened.
+		/// </summary>
+		public override Result OnMouseMove(object sender, MouseEventArgs e, IViewMapGeo viewMap)
+		{
+			Result result = base.OnMouseMove(sender, e, viewMap);
+			if (this.finishOnMouseUp && this.startPoint == null && e.Button == MouseButtons.Left)
+			{
+				return this.TransferPoint(this.currentPoint);
+			}
+			return result;
+		}
+
 		public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
 		{
 			// Dragging: releasing the left button where the mouse went down and moved to ends the move.

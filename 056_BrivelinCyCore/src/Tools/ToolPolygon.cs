@@ -85,8 +85,17 @@ namespace Torvolio.CyCore.Tools
 			get { return this.IsClosedType ? 3 : 2; }
 		}
 
+		/// <summary>
+		/// A click finishes the polygon only when it closed a closed kind (the last point taken
+		/// lies on the first one).
+		/// </summary>
 		public override Result MouseDownResult()
 		{
+			if (this.IsClosedType && this.poly.PointCount >= this.MinimumPointCount && this.lastTransferPoint != null
+				&& this.lastTransferPoint.Equals(this.poly.Points[0]))
+			{
+				return Result.Done;
+			}
 			return Result.GoOn;
 		}
 

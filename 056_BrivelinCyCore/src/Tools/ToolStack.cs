@@ -9,7 +9,8 @@ namespace Torvolio.CyCore.Tools
 {
 	/// <summary>
 	/// The running tools of a document. The top tool gets the views' mouse and key events; a tool
-	/// that answers other than GoOn is taken off the stack, and the tool under it gets the result
+	/// that answers other than GoOn is taken off the stack (a Done to a point only when the tool's
+	/// MouseDownResult agrees, see HandlePoint), and the tool under it gets the result
 	/// (a point or an object of a nested point-construction tool) and becomes active again. An
 	/// exclusive tool ends all running tools when it is pushed; a nestable tool runs on top of them.
 	/// </summary>
@@ -112,7 +113,7 @@ namespace Torvolio.CyCore.Tools
 				if (result == Tool.Result.Point && tool.CurrentPoint != null)
 				{
 					next.CurrentTransferPoint = new Vector3(tool.CurrentPoint);
-					this.Handle(next.TransferPoint());
+					this.HandlePoint(next, next.TransferPoint());
 				}
 			}
 
@@ -155,6 +156,22 @@ namespace Torvolio.CyCore.Tools
 			return result;
 		}
 
+		/// <summary>
+		/// Takes the tool off the stack when its answer to a point ends it. A Done ends the tool only
+		/// when the tool's own MouseDownResult says that its points are complete: a tool that answers
+		/// Done to each point and has started its input anew (the 2D circle, arc and ellipse tools
+		/// after each shape) goes on.
+		/// </summary>
+		public Tool.Result HandlePoint(Tool tool, Tool.Result result)
+		{
+			if (result == Tool.Result.Done && tool != null && tool.MouseDownResult() == Tool.Result.GoOn)
+			{
+				return result;
+			}
+
+			return this.Handle(result);
+		}
+
 		#region events of the views
 
 		public Tool.Result OnMouseEnter(object sender, EventArgs e, IViewMapGeo viewMap)
@@ -178,13 +195,13 @@ namespace Torvolio.CyCore.Tools
 		public Tool.Result OnMouseDown(object sender, MouseEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool tool = this.Peek();
-			return tool != null ? this.Handle(tool.OnMouseDown(sender, e, viewMap)) : Tool.Result.GoOn;
+			return tool != null ? this.HandlePoint(tool, tool.OnMouseDown(sender, e, viewMap)) : Tool.Result.GoOn;
 		}
 
 		public Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
 		{
 			Tool tool = this.Peek();
-			return tool != null ? this.Handle(tool.OnMouseUp(sender, e, viewMap, contextMenu)) : Tool.Result.GoOn;
+			return tool != null ? this.HandlePoint(tool, tool.OnMouseUp(sender, e, viewMap, contextMenu)) : Tool.Result.GoOn;
 		}
 
 		public Tool.Result OnMouseWheel(object sender, MouseEventArgs e, IViewMapGeo viewMap)

@@ -18,7 +18,8 @@ namespace Torvolio.CyCore.Tools
 		protected Vector3 startPoint;
 		protected Vector3List points;
 		/// <summary>
-		/// With freezeInput set the tool takes no points (it only shows its cursor).
+		/// With freezeInput set the second point only fixes the direction of the input, and the
+		/// length follows from a typed value or a further point (see the wall tool).
 		/// </summary>
 		protected bool freezeInput;
 		/// <summary>
@@ -149,11 +150,6 @@ namespace Torvolio.CyCore.Tools
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			if (this.freezeInput)
-			{
-				return Result.GoOn;
-			}
-
 			base.TransferPoint(point);
 			this.count++;
 			if (this.count == 1)

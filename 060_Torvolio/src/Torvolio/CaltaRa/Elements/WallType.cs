@@ -20,6 +20,8 @@ namespace Torvolio.CaltaRa.Elements
         UnderBeam,
         UpstandBeam,
         FacadeElements,
-        StripFoundation
+        StripFoundation,
+        Half_Timbered,
+        Circular
     }
 }

@@ -522,7 +522,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
       CyConfigCategory category = eventArgs.ConfigCategory;
       if(category != null)
       {
-				int wallTypeValue = 0;
+				// Without a stored option the properties keep the wall type they were made for.
+				int wallTypeValue = (int)fWallType;
 				CyConfigOption option = category.Options["WallType"];
 				if(option == null)
 					success = false;
