@@ -102,5 +102,114 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
             });
         }
+
+        /// <summary>A circle by its centre and a point on it; with the three-point kind three points on one line give
+        /// no circle (the tool takes the next three), three others the circle through them. The tool goes on after
+        /// each circle.</summary>
+        [Fact]
+        public void CirclesByCentreAndRadiusAndByThreePoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Circle");
+                Assert.IsType<CircleTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                ProgramWindow.Point(0.1, 0.1);
+                Assert.IsType<CircleTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                ProgramWindow.Point(0.4, 0.5);
+                BaseCircle byCentre = Assert.Single(Drawn<BaseCircle>(view));
+                AssertNear(new Vector3(0.1, 0.1, 0), byCentre.Circle.Center);
+                Assert.Equal(0.5, byCentre.Circle.Radius, 9);
+                Assert.Equal(0, ((CircleTool)CyApp.ActiveDocument.ToolStack.Peek()).Count);
+
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("CircleHow3").ToString());
+                CircleTool threePoints = Assert.IsType<CircleTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Equal(ToolCircle.CircleType.ThreePointsToCircle, threePoints.Type);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0.2, 0.2);
+                ProgramWindow.Point(0.5, 0.5);
+                Assert.Single(Drawn<BaseCircle>(view));
+                Assert.Same(threePoints, CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Equal(0, threePoints.Count);
+
+                ProgramWindow.Point(0.3, 0);
+                ProgramWindow.Point(0, 0.3);
+                ProgramWindow.Point(-0.3, 0);
+                BaseCircle byThree = Drawn<BaseCircle>(view).Single(c => c != byCentre);
+                AssertNear(new Vector3(0, 0, 0), byThree.Circle.Center);
+                Assert.Equal(0.3, byThree.Circle.Radius, 9);
+            });
+        }
+
+        /// <summary>Moving the mouse over the view while a tool draws its cursor, and releasing the cursor's drawing
+        /// objects, leaves the program running.</summary>
+        [Fact]
+        public void MovingTheMouseWithAToolOnDrawsTheCursor()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, "Line");
+                ClickAt(view, new Point(120, 120));
+                for (int x = 120; x < 320; x += 20)
+                {
+                    ProgramWindow.Mouse(view, "MouseMove", x, 200, MouseButtons.None);
+                    System.Windows.Forms.Application.DoEvents();
+                }
+                view.Refresh();
+                GC.Collect();
+                GC.WaitForPendingFinalizers();
+                Assert.IsType<LineTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Equal(1, ((LineTool)CyApp.ActiveDocument.ToolStack.Peek()).Count);
+            });
+        }
+
+        /// <summary>A text placed with the text tool is moved, rotated and mirrored by the window's commands, and each
+        /// undo takes one step back to where the text was before it.</summary>
+        [Fact]
+        public void TextMovedRotatedMirroredAndUndoneStepByStep()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, null);
+                window.InvokeToolClickEvent("TextHow1");
+                ProgramWindow.Answering(form =>
+                {
+                    TextBoxBase box = ProgramWindow.AllControls(form).OfType<TextBoxBase>().FirstOrDefault();
+                    if (box != null)
+                        box.Text = "Entrance";
+                    return ProgramWindow.AllControls(form).OfType<Button>().FirstOrDefault(b => b.DialogResult == DialogResult.OK);
+                }, () => ProgramWindow.Point(0.1, 0.1));
+                ProgramWindow.Key(view, Keys.Escape);
+                BText text = Assert.Single(Drawn<BText>(view));
+                CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(text, 0.0) }, true);
+
+                List<Matrix4> before = new List<Matrix4>();
+                before.Add(new Matrix4(text.Transformation.Matrix));
+                window.InvokeToolClickEvent("MoveSelectionPoint");
+                ProgramWindow.Point(0.1, 0.1);
+                ProgramWindow.Point(0.3, 0.2);
+                AssertNear(new Vector3(0.3, 0.2, 0), text.Position);
+
+                before.Add(new Matrix4(text.Transformation.Matrix));
+                window.InvokeToolClickEvent("RotateSelectionViewPlane");
+                ProgramWindow.Point(0.3, 0.2);
+                ProgramWindow.Point(0.3, 0.5);
+                Assert.NotEqual(before[1].XAxis.ToString(), text.Transformation.Matrix.XAxis.ToString());
+
+                before.Add(new Matrix4(text.Transformation.Matrix));
+                window.InvokeToolClickEvent("MirrorAxis");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(0, 1);
+                AssertNear(new Vector3(-0.3, 0.2, 0), text.Position);
+                Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
+
+                for (int step = before.Count - 1; step >= 0; step--)
+                {
+                    window.InvokeToolClickEvent("Undo");
+                    BText now = Assert.Single(Drawn<BText>(view));
+                    AssertNear(before[step].Origin, now.Position);
+                    AssertNear(before[step].XAxis, now.Transformation.Matrix.XAxis);
+                }
+            });
+        }
     }
 }
