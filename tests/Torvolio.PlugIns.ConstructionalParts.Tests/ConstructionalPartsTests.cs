@@ -1,77 +1,142 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.Remoting.Messaging;
-using System.Runtime.Remoting.Proxies;
-using Torvolio.CaltaRa;
+using System.Drawing;
+using System.Windows.Forms;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.PlugIn;
+using Torvolio.CyMath;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
 using Xunit;
-using Application = Torvolio.CyCore.Application;
+using CyApp = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.ConstructionalParts.Tests
 {
-    /// <summary>The start as Main runs it; the window (IMDIParent) keeps the categories the plug-ins add and
-    /// otherwise does nothing.</summary>
-    class MainWindow : RealProxy
-    {
-        MainWindow() : base(typeof(IMDIParent)) { }
-
-        public static readonly List<CategoryToolsData> Categories = new List<CategoryToolsData>();
-
-        public override IMessage Invoke(IMessage msg)
-        {
-            var call = (IMethodCallMessage)msg;
-            if (call.MethodName == "CategoryAddTools")
-                Categories.Add((CategoryToolsData)call.Args[0]);
-            Type t = ((MethodInfo)call.MethodBase).ReturnType;
-            return new ReturnMessage(t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null, null, 0, null, call);
-        }
-
-        public static void Start()
-        {
-            PrilaZo.GlobalConfig.Initialize();
-            PrilaZo.VersionResources.Initialize();
-            PrilaZo.IO.IOManager.Initialize();
-            PrilaZo.GlobalConfig.ReadExeConfigFile();
-            Application.Initialize();
-            Application.RegisterCoreBaseObjectTypes();
-            Application.RegisterCoreBaseProperties();
-            CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = (IMDIParent)new MainWindow().GetTransparentProxy();
-            AECManager.Initialize();
-        }
-    }
-
+    /// <summary>Walls and a window of the constructional parts plug-in, drawn in the 2D view of a new document in
+    /// the program's window.</summary>
     public class ConstructionalPartsTests
     {
-        /// <summary>The host finds the plug-in built into the program's plug-in folder (bin/PlugIns) and initializes
-        /// it: it adds its category of constructional part tools to the window.</summary>
-        [Fact]
-        public void HostInitializesThePlugInWhichAddsItsToolCategory()
+        static View2D NewDocument(MDIParent window)
         {
-            MainWindow.Start();
-            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            string plugIns = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "PlugIns");
-            File.Copy(Path.Combine(plugIns, "Torvolio.PlugIns.ConstructionalParts.dll"), Path.Combine(dir, "Torvolio.PlugIns.ConstructionalParts.dll"));
-            try
+            List<View2D> before = window.MdiChildren.OfType<View2D>().ToList();
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            System.Windows.Forms.Application.DoEvents();
+            // The user works in the new document's view.
+            View2D view = window.MdiChildren.OfType<View2D>().Single(v => !before.Contains(v));
+            if (window.ActiveMdiChild != view)
+                view.Activate();
+            System.Windows.Forms.Application.DoEvents();
+            Assert.Same(view.Document, CyApp.ActiveDocument);
+            return view;
+        }
+
+        /// <summary>Clicks a tool of the plug-in's category as the window hands the click on: to the handler of the
+        /// "how" tool, with the id of the "what" tool it belongs to. (The window keeps the categories the plug-ins
+        /// give it; it does not show this category's tools in its bars yet.)</summary>
+        static void ClickPlugInTool(MDIParent window, View2D view, string what, string how)
+        {
+            Hashtable categories = (Hashtable)typeof(MDIParent).GetField("categoriesById", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(window);
+            Guid howId = ResourceHelper.GetGuid(how);
+            ToolsData howTool = categories.Values.OfType<CategoryToolsData>().SelectMany(c => All(c.CategoryTools)).First(t => t.ToolID == howId);
+            howTool.ToolClickHandler(view, ResourceHelper.GetGuid(what));
+        }
+
+        static IEnumerable<ToolsData> All(ToolsDataList tools)
+        {
+            foreach (ToolsData tool in tools ?? new ToolsDataList())
             {
-                Application.PlugInHost.CollectPlugIns(dir);
-                PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().Namespace == "Torvolio.PlugIns.ConstructionalParts");
-                Application.InitializePlugIns();
-                Assert.True(data.Initialized);
-                CategoryToolsData category = MainWindow.Categories.First(c => c.CategoryPlugIn == data.PlugIn);
-                Assert.Equal("Constructional parts", category.CategoryName);
-                Assert.NotEmpty(category.CategoryTools);
+                yield return tool;
+                foreach (ToolsData sub in All(tool.SubOrHowTools))
+                    yield return sub;
             }
-            finally
+        }
+
+        /// <summary>The mouse moved to a pixel of the view and clicked there.</summary>
+        static void Click(View2D view, Point p)
+        {
+            ProgramWindow.Mouse(view, "MouseMove", p.X, p.Y, MouseButtons.None);
+            ProgramWindow.Click(view, p.X, p.Y);
+        }
+
+        static List<T> Inserted<T>(View2D view)
+        {
+            return view.ActiveFoil.BaseObjectList.Cast<object>().OfType<T>().ToList();
+        }
+
+        static void AssertNear(Vector3 expected, Vector3 actual)
+        {
+            Assert.True(expected.GetDistanceTo(actual) < 1e-6, "expected " + expected + ", got " + actual);
+        }
+
+        /// <summary>"Two points" for an outer wall: a click starts the wall, a second click gives its direction and
+        /// brings up the input of its length; the length typed there ends the wall.</summary>
+        [Fact]
+        public void TwoPointsWallToolMakesAWallFromItsPoints()
+        {
+            ProgramWindow.Run(window =>
             {
-                Application.FinalizePlugIns();
-                Directory.Delete(dir, true);
-            }
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow2");
+                Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                Click(view, new Point(100, 200));
+                List<string> asked = ProgramWindow.Answering(form =>
+                {
+                    NumericEditor length = ProgramWindow.AllControls(form).OfType<NumericEditor>().FirstOrDefault(c => c.Name == "numDistance");
+                    if (length == null)
+                        return null;
+                    length.Value = 5.0;
+                    return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnEnter");
+                }, () => Click(view, new Point(300, 200)));
+                Assert.Single(asked);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                // the typed length is that of the wall side the input goes by
+                Assert.InRange(wall.Length, 5.0 - 0.4, 5.0 + 0.4);
+                Vector3 start = map.DCtoWC(new Point(100, 200));
+                Assert.True(Math.Min(wall.CenterLine.p1.GetDistanceTo(start), wall.CenterLine.p2.GetDistanceTo(start)) < 0.5);
+                Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
+            });
+        }
+
+        /// <summary>"Multi two points": each point after the first ends a wall that starts where the last one
+        /// ended; a window placed "free" by a click on the first wall is inserted into it.</summary>
+        [Fact]
+        public void MultiTwoPointsWallsGetAWindowPlacedFree()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(6, 0);
+                ProgramWindow.Point(6, 4);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Assert.Equal(2, walls.Count);
+                BaseWall first = walls.Single(w => Math.Abs(w.CenterLine.p1.y) < 1e-6 && Math.Abs(w.CenterLine.p2.y) < 1e-6);
+                Assert.Equal(6.0, first.Length, 6);
+                ProgramWindow.Key(view, System.Windows.Forms.Keys.Escape);
+
+                // A plan view of the document (Window/New 2D view), zoomed out until the walls are in it, then a
+                // click on the middle of the first wall.
+                List<View2D> views = window.MdiChildren.OfType<View2D>().ToList();
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                view = window.MdiChildren.OfType<View2D>().Single(v => !views.Contains(v));
+                map = (ViewMap2D)view.ViewMap;
+                for (int step = 0; step < 20 && !view.ClientRectangle.Contains(map.WCtoDC(new Vector3(6, 4, 0))); step++)
+                    window.InvokeToolClickEvent("ZoomOut");
+                Assert.True(view.ClientRectangle.Contains(map.WCtoDC(new Vector3(0, 0, 0))));
+                ClickPlugInTool(window, view, "WindowToolConstruction", "WindowHowConstructionFree");
+                Click(view, map.WCtoDC(new Vector3(3, 0, 0)));
+                BaseOpening window1 = Assert.Single(first.Openings.Cast<BaseOpening>());
+                Assert.IsType<BaseWindowConstruction>(window1);
+            });
         }
     }
 }

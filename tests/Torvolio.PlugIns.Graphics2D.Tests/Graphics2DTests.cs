@@ -23,9 +23,15 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         /// <summary>File/New, then the tool of the 2D graphics category with the given caption.</summary>
         static View2D NewDocumentWithTool(MDIParent window, string caption)
         {
+            List<View2D> before = window.MdiChildren.OfType<View2D>().ToList();
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
             System.Windows.Forms.Application.DoEvents();
-            View2D view = window.MdiChildren.OfType<View2D>().Single(v => v.Document == CyApp.ActiveDocument);
+            // The user works in the new document's view.
+            View2D view = window.MdiChildren.OfType<View2D>().Single(v => !before.Contains(v));
+            if (window.ActiveMdiChild != view)
+                view.Activate();
+            System.Windows.Forms.Application.DoEvents();
+            Assert.Same(view.Document, CyApp.ActiveDocument);
             if (caption != null)
                 StartTool(window, caption);
             return view;

@@ -41,14 +41,19 @@ namespace Torvolio.CyCore.Tools
 		protected override void OnFormClosing(FormClosingEventArgs e)
 		{
 			this.beingClosed = true;
+			// Mono reports a modal window that ends by a button's dialog result as closed by the
+			// user; Windows does not, and the options controls go by Windows.
+			FormClosingEventArgs closing = this.Modal && this.DialogResult != DialogResult.None && e.CloseReason == CloseReason.UserClosing
+				? new FormClosingEventArgs(CloseReason.None, e.Cancel) : e;
 			foreach (Control control in this.Controls)
 			{
 				ToolOptionsControl optionsControl = control as ToolOptionsControl;
 				if (optionsControl != null)
 				{
-					optionsControl.ParentClosing(e);
+					optionsControl.ParentClosing(closing);
 				}
 			}
+			e.Cancel = closing.Cancel;
 
 			base.OnFormClosing(e);
 			if (e.Cancel)
