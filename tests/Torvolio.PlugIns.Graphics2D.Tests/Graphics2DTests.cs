@@ -186,6 +186,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 }, () => ProgramWindow.Point(0.1, 0.1));
                 ProgramWindow.Key(view, Keys.Escape);
                 BText text = Assert.Single(Drawn<BText>(view));
+                // (selecting by a click is the lines' job; the text is selected as the document selects)
                 CyApp.ActiveDocument.SelectObjects(new SelectionList { new Selection(text, 0.0) }, true);
 
                 List<Matrix4> before = new List<Matrix4>();
