@@ -78,8 +78,6 @@ namespace Torvolio.Tests
                                 window.Invoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
                             ui.Join(10000);
                         };
-
-
                     }
                     if (startFailure != null)
                         throw new Exception("the main window failed to start", startFailure);
