@@ -336,6 +336,12 @@ namespace Torvolio.CyCore
 				BaseObject baseObject = item as BaseObject;
 				if (baseObject != null && baseObject.Foil == this)
 				{
+					// The views show the object where it is now: its representation is built anew.
+					if (this.Document != null)
+					{
+						this.Document.ViewManRemove(baseObject);
+						this.Document.ViewManInsert(baseObject);
+					}
 					baseObject.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectFinalizedTransform, eventData);
 				}
 			}

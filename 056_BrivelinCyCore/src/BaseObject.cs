@@ -1247,8 +1247,15 @@ namespace Torvolio.CyCore
 		{
 		}
 
+		/// <summary>
+		/// Takes the object's representation out of the view manager (see ViewMan.RemoveBaseObject).
+		/// </summary>
 		public virtual void RemoveRepresentation(ViewMan viewMan, bool updateOnly)
 		{
+			if (viewMan != null)
+			{
+				viewMan.RemoveBaseObject(this, updateOnly);
+			}
 		}
 
 		public virtual void Select(ViewMan viewMan)

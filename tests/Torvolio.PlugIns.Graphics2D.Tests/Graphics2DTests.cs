@@ -105,6 +105,8 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 ProgramWindow.Mouse(view, "MouseUp", 150, 140);
                 AssertNear(start + (map.DCtoWC(new Point(150, 140)) - map.DCtoWC(new Point(150, 100))), upper.StartPoint);
                 AssertNear(lowerStart, lower.StartPoint);
+                // The view shows it there: the line is under the mouse at its new place.
+                Assert.Contains(upper, map.ObjectsUnderCursor(new Point(150, 140), new ObjectDetectionArgs()).Cast<IBaseObject>());
                 Assert.True(CyApp.ActiveDocument.ToolStack.IsEmpty);
             });
         }
