@@ -310,6 +310,19 @@ namespace Torvolio.CyCore
 
 		public virtual FoilUpdateResult InitializeTransform(BaseObjectCollList objects, Document.UndoMode undoMode)
 		{
+			// The objects of this foil go into the document's open undo entry (moved, rotated,
+			// mirrored...), which keeps them by guid; the entry's data holds the change itself.
+			if (undoMode == Document.UndoMode.CreateItem && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
+			{
+				foreach (IBaseObject item in objects)
+				{
+					BaseObject baseObject = item as BaseObject;
+					if (baseObject != null && baseObject.Foil == this)
+					{
+						this.Document.DocUndoManager.AddElement(baseObject);
+					}
+				}
+			}
 			return this.BeginUpdate(objects);
 		}
 
@@ -323,6 +336,12 @@ namespace Torvolio.CyCore
 				BaseObject baseObject = item as BaseObject;
 				if (baseObject != null && baseObject.Foil == this)
 				{
+					// The views show the object where it is now: its representation is built anew.
+					if (this.Document != null)
+					{
+						this.Document.ViewManRemove(baseObject);
+						this.Document.ViewManInsert(baseObject);
+					}
 					baseObject.FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectFinalizedTransform, eventData);
 				}
 			}
