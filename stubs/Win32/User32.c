@@ -35,3 +35,20 @@ int RegisterWindowMessageA(const char *lpString)
 {
     return RegisterWindowMessage(lpString);
 }
+
+/*
+ * GetDC, ReleaseDC: this machine has no Windows display device contexts, so a window has no DC
+ * (NULL, as Windows answers when it cannot give one) and there is none to release (0).
+ */
+void *GetDC(void *hWnd)
+{
+    (void)hWnd;
+    return NULL;
+}
+
+int ReleaseDC(void *hWnd, void *hDC)
+{
+    (void)hWnd;
+    (void)hDC;
+    return 0;
+}

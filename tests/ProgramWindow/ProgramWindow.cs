@@ -68,6 +68,11 @@ namespace Torvolio.Tests
                         ui.SetApartmentState(ApartmentState.STA);
                         ui.IsBackground = true;
                         ui.Start();
+                        // Mono does not end a thread that waits in the message loop: the loop is ended when the
+                        // runner unloads the test domain or the process exits.
+                        EventHandler end = (sender, args) => Stop(ui);
+                        AppDomain.CurrentDomain.DomainUnload += end;
+                        AppDomain.CurrentDomain.ProcessExit += end;
                         if (!ready.WaitOne(300000))
                             startFailure = new TimeoutException("the main window did not come up");
                     }
@@ -75,6 +80,16 @@ namespace Torvolio.Tests
                         throw new Exception("the main window failed to start", startFailure);
                     return window;
                 }
+            }
+        }
+
+        static void Stop(Thread ui)
+        {
+            MDIParent main = window;
+            if (main != null && !main.IsDisposed && ui.IsAlive)
+            {
+                main.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
+                ui.Join(10000);
             }
         }
 

@@ -1,121 +1,111 @@
 using System;
-using System.IO;
 using System.Linq;
-using System.Reflection;
-using System.Runtime.Remoting.Messaging;
-using System.Runtime.Remoting.Proxies;
 using System.Windows.Forms;
-using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.Openings;
 using Torvolio.CaltaRa.Elements.Stair;
-using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
-using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyMath;
+using Torvolio.CyGUI.Controls;
+using Torvolio.PlugIns.ConstructionalParts.Ceiling;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
 using Xunit;
-using Application = Torvolio.CyCore.Application;
+using CyApp = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.StairConstruction.Tests
 {
-    /// <summary>The start as Main and the window run it, a new document as NewDocument makes it; the window
-    /// (IMDIParent) and the view the user draws in (IViewMapGeo) take every call and do nothing.</summary>
-    class Model : RealProxy
-    {
-        Model(Type type) : base(type) { }
-
-        public static T Of<T>() => (T)new Model(typeof(T)).GetTransparentProxy();
-
-        public override IMessage Invoke(IMessage msg)
-        {
-            var call = (IMethodCallMessage)msg;
-            Type t = ((MethodInfo)call.MethodBase).ReturnType;
-            return new ReturnMessage(t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null, null, 0, null, call);
-        }
-
-        public static BStory NewDocument()
-        {
-            PrilaZo.GlobalConfig.Initialize();
-            PrilaZo.VersionResources.Initialize();
-            PrilaZo.IO.IOManager.Initialize();
-            PrilaZo.GlobalConfig.ReadExeConfigFile();
-            Application.Initialize();
-            Application.RegisterCoreBaseObjectTypes();
-            Application.RegisterCoreBaseProperties();
-            CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = Model.Of<IMDIParent>();
-            AECManager.Initialize();
-            var doc = new Document();
-            Application.DocList.Add(doc);
-            doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);
-            doc.AddFoil(new BFoilShell(doc, new WorkingPlane("Shell")), true);
-            doc.DocUndoManager.Activate();
-            typeof(DocumentManager).GetMethod("OnDocumentCreated", BindingFlags.NonPublic | BindingFlags.Instance)
-                .Invoke(Application.DocManager, new object[] { new DocumentEventArgs(doc) });
-            return AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
-        }
-    }
-
+    /// <summary>The stair tools in the program's window: a new document (a storey of 2.8 m), the stair category's
+    /// tools clicked, points fed through the tool's input, the walking line ended by a double click in the 2D view
+    /// and the stair dialog answered with OK.</summary>
     public class StairConstructionTests
     {
-        static System.Collections.Generic.IEnumerable<Control> Flatten(Control c) =>
-            new[] { c }.Concat(c.Controls.Cast<Control>().SelectMany(Flatten));
-
-        /// <summary>The host finds and initializes the plug-in (stair type and its properties registered); its
-        /// two-point tool takes a 3.5 m walking line, the stair dialog with the plug-in's pages is confirmed,
-        /// and a 3 m high stair is inserted whose steps follow 2 * rise + going = 0.63: 15 risers of 0.2 on
-        /// goings of 0.25.</summary>
-        [Fact]
-        public void TwoPointToolInsertsAStairWhoseStepsFollowTheRule()
+        /// <summary>File/New (its kind of project answered with OK); the user clicks into the new document's 2D
+        /// view, which makes it the active view.</summary>
+        static Document NewDocument(MDIParent window)
         {
-            BStory story = Model.NewDocument();
-            Document doc = story.Document;
-            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            File.Copy(typeof(StairConstruction).Assembly.Location, Path.Combine(dir, "Torvolio.PlugIns.StairConstruction.dll"));
-            Application.PlugInHost.CollectPlugIns(dir);
-            Application.InitializePlugIns();
-            PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(StairConstruction).FullName);
-            Assert.True(data.Initialized, string.Join("|", Application.PlugInHost.LoadErrors));
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            Document doc = (Document)CyApp.DocList[CyApp.DocList.Count - 1];
+            CyApp.ActivateView(window.MdiChildren.OfType<IView>().Last(v => v.Document == doc));
+            System.Windows.Forms.Application.DoEvents();
+            Assert.Same(doc, CyApp.ActiveDocument);
+            return doc;
+        }
 
-            var tool = new StairTool(doc, story.CurrentFoil, "Stair", null, Tool.ExclusiveMode.Exclusive, StairTool.CursorType.TwoPoints);
-            typeof(Tool).GetField("currentViewMap", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(tool, Model.Of<IViewMapGeo>());
-            tool.Poly.Points.Add(new Vector3(0, 0, 0));
-            tool.Poly.Points.Add(new Vector3(3.5, 0, 0));
+        /// <summary>Draws a walking line with the stair tool of the given how-tool, ends it and answers the dialog
+        /// with OK; returns the number of steps the dialog showed.</summary>
+        static double DrawStair(MDIParent window, string howTool, params double[] xy)
+        {
+            window.InvokeToolClickEvent(ResourceHelper.GetGuid("StairConstruction").ToString());
+            window.InvokeToolClickEvent(ResourceHelper.GetGuid("StairConObject").ToString());
+            window.InvokeToolClickEvent(ResourceHelper.GetGuid(howTool).ToString());
+            for (int i = 0; i < xy.Length; i += 2)
+                ProgramWindow.Point(xy[i], xy[i + 1]);
+            double shownSteps = 0;
+            IView view = CyApp.ActiveView;
+            ProgramWindow.Answering(dialog =>
+            {
+                shownSteps = ProgramWindow.AllControls(dialog).OfType<NumericEditor>().Single(n => n.Name == "numStairSteps").Value;
+                return ProgramWindow.AllControls(dialog).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK");
+            }, () => ((IViewMapGeo)view.ViewMap).OnDoubleClick(view, EventArgs.Empty));
+            return shownSteps;
+        }
 
-            BaseStair stair = null;
-            int pages = 0;
-            Document.InsertObjectsEventHandler inserted = (d, e) => stair = stair ?? e.Objects.OfType<BaseStair>().FirstOrDefault();
-            Document.InsertedObjects += inserted;
-            var timer = new Timer { Interval = 100 };
-            timer.Tick += (s, e) =>
-            {
-                Form dialog = System.Windows.Forms.Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal);
-                if (dialog == null) return;
-                timer.Stop();
-                pages = dialog.Controls.Cast<Control>().SelectMany(Flatten).Count(c => c.GetType().Assembly.GetName().Name == "Torvolio.PlugIns.StairConstruction");
-                dialog.DialogResult = DialogResult.OK;
-            };
-            timer.Start();
-            try
-            {
-                Assert.Equal(Tool.Result.Done, tool.Finish(false));
-            }
-            finally
-            {
-                timer.Stop();
-                Document.InsertedObjects -= inserted;
-                Directory.Delete(dir, true);
-            }
+        static BaseStairProperties PropsOf(BaseStair stair) =>
+            (BaseStairProperties)stair.Properties.GetTypedObject(typeof(BaseStairProperties));
 
-            Assert.True(pages > 0);
-            Assert.NotNull(stair);
-            var props = (BaseStairProperties)stair.Properties.GetTypedObject(typeof(BaseStairProperties));
-            Assert.Equal(story.Height, props.StairHeight, 6);
-            Assert.Equal(2.8, props.StairHeight, 6);
-            Assert.Equal(15, props.StairSteps);
-            Assert.Equal(2.8 / 15, props.StepHeight, 6);
-            Assert.Equal(0.25, props.Going, 6);
+        /// <summary>A ceiling drawn over the storey (with the ceiling tool of the constructional parts), then a
+        /// straight stair of 3.5 m by two points: its steps follow 2 * rise + going = 0.63 (15 risers on goings of
+        /// 0.25) and it cuts its opening into the ceiling: a ceiling hole that the ceiling holds.</summary>
+        [Fact]
+        public void StraightStairUnderACeilingCutsItsOpening()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+                // The ceiling tool started as its click handler starts it (the window does not list the
+                // constructional parts' tools yet).
+                doc.ToolStack.Push(new CeilingToolRectangle(doc, CyApp.ActiveView.ActiveFoil, "Ceiling", null, Tool.ExclusiveMode.Exclusive), true);
+                ProgramWindow.Point(-1, -2);
+                ProgramWindow.Point(6, 3);
+                doc.ToolStack.Pop(Tool.Result.Exit);
+                BaseCeiling ceiling = Assert.Single(doc.FindBaseObjectsByType<BaseCeiling>(false));
+
+                DrawStair(window, "StairConObjectHow1", 0, 0, 3.5, 0);
+
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BaseStairProperties props = PropsOf(stair);
+                Assert.Equal(15, props.StairSteps);
+                Assert.Equal(2.8 / 15, props.StepHeight, 6);
+                Assert.Equal(0.25, props.Going, 6);
+                BaseHole hole = Assert.IsType<BaseHole>(stair.Aperture);
+                Assert.Equal(HoleType.Ceiling, hole.HoleProps.HoleType);
+                Assert.Contains(hole, ceiling.Openings.Cast<object>());
+            });
+        }
+
+        /// <summary>A stair with landings on three points (4 m, then 3 m at a right angle): the dialog shows the
+        /// steps worked out for the storey height, and the stair is inserted with two flights whose steps add up
+        /// to its steps, with its solids.</summary>
+        [Fact]
+        public void StairWithLandingsOnThreePointsIsInsertedWithItsSteps()
+        {
+            ProgramWindow.Run(window =>
+            {
+                Document doc = NewDocument(window);
+
+                double shownSteps = DrawStair(window, "StairConObjectHow3", 0, 0, 4, 0, 4, 3);
+
+                BaseStair stair = Assert.Single(doc.FindBaseObjectsByType<BaseStair>(false));
+                BaseStairProperties props = PropsOf(stair);
+                Assert.Equal(eStairType.SolidLanding, props.StairType);
+                Assert.True(props.StairSteps > 10, "steps: " + props.StairSteps);
+                Assert.Equal(props.StairSteps, (int)shownSteps);
+                Assert.Equal(2.8, props.StairSteps * props.StepHeight, 6);
+                Assert.Equal(2, stair.StairModel.Flights.Length);
+                Assert.Equal(props.StairSteps, stair.StairModel.Flights.Sum(f => f.mProps.StairSteps));
+                Assert.NotEmpty(stair.Solids);
+            });
         }
     }
 }

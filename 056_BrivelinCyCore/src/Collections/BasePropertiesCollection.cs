@@ -60,9 +60,21 @@ namespace Torvolio.CyCore.Collections
 			return list;
 		}
 
+		/// <summary>
+		/// All registered properties of the base object type, of every sub type (a hole's list holds its wall
+		/// and its ceiling properties; the object takes those of its own sub type).
+		/// </summary>
 		public BasePropertiesCollList FindBasePropertiesList(Type baseObjectType)
 		{
-			return this.FindBasePropertiesList(baseObjectType, 0);
+			BasePropertiesCollList list = new BasePropertiesCollList();
+			foreach (BaseProperties props in this)
+			{
+				if (props != null && props.BaseObjectType == baseObjectType)
+				{
+					list.Add(props);
+				}
+			}
+			return list;
 		}
 	}
 }

@@ -1510,6 +1510,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 						num2++;
 					}
 				}
+				RSE.LinkElements();
 				return true;
 			}
 			catch
