@@ -2,61 +2,89 @@ using System.Collections;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
 using Torvolio.PrilaZo.Configuration;
+using Torvolio.Tests;
 using Xunit;
-using Application = Torvolio.CyCore.Application;
+using CyApp = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.HtmlHelp.Tests
 {
+    /// <summary>The help plug-in in the program's window.</summary>
     public class HtmlHelpTests
     {
-        /// <summary>
-        /// Loads one entry of a help configuration the way Initialize does after its video card query (which
-        /// Mono's System.Management does not serve) and asks for the help of the entry's button.
-        /// </summary>
-        static readonly HtmlHelp plugIn = new HtmlHelp();
+        /// <summary>The help plug-in that the program's host created and initialized (its video card query
+        /// answered on this machine); fails when the host did not initialize it.</summary>
+        static HtmlHelp PlugIn()
+        {
+            PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == typeof(HtmlHelp).FullName);
+            Assert.True(data.Initialized, string.Join("|", CyApp.PlugInHost.LoadErrors.Cast<object>().Where(e => e.ToString().Contains("HtmlHelp"))));
+            return (HtmlHelp)data.PlugIn;
+        }
 
-        static HtmlHelpDialog RequestHelp(string buttonId, string link, bool hidden)
+        /// <summary>Adds a help entry for a button as Initialize loads the entries of the help configuration.</summary>
+        static void AddEntry(HtmlHelp plugIn, string buttonId, string link, bool hidden)
         {
             CyConfig config = new CyConfig("HtmlHelpTest", false, CyConfigStorageType.TempPath);
-            typeof(HtmlHelp).GetField("HomeFilepath", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, config.Path);
             CyConfigCategory category = config.Categories[buttonId + "Help", true];
             category.SetValue("Link", link);
-            category.SetValue("Name", "Walls");
+            category.SetValue("Name", buttonId + " help");
             category.SetValue("ButtonId", buttonId);
-            object entry = typeof(HtmlHelp).GetMethod("Parse", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(plugIn, new object[] { category });
-            ((IList)typeof(HtmlHelp).GetField("Entries", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Add(entry);
-            Application.Settings.Message.MessageStates[buttonId + "Help"] = !hidden;
-
-            Application.ShowHtmlHelp(buttonId, true);
-            return System.Windows.Forms.Application.OpenForms.OfType<HtmlHelpDialog>().SingleOrDefault(f => !f.IsDisposed && f.Text == "Walls");
+            object entry = plugIn.GetType().GetMethod("Parse", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(plugIn, new object[] { category });
+            ((IList)plugIn.GetType().GetField("Entries", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Add(entry);
+            CyApp.Settings.Message.MessageStates[buttonId + "Help"] = !hidden;
         }
 
-        /// <summary>A help request for a button opens the help dialog with the page of the button's entry.</summary>
+        static Form[] HelpDialogs(string title) =>
+            System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => !f.IsDisposed && f.Visible && f.Text == title).ToArray();
+
+        /// <summary>The host initializes the help plug-in in the window; the stair tool clicked in a new
+        /// document asks for its help ("InsertStair"), and the help window opens with the entry's page.</summary>
         [Fact]
-        public void HelpRequestOpensTheEntrysPage()
+        public void HelpRequestOfAToolOpensItsPage()
         {
-            HtmlHelpDialog dialog = RequestHelp("WallTool", "https://help.example.com/walls.html", false);
-            try
+            ProgramWindow.Run(window =>
             {
-                Assert.NotNull(dialog);
-                CefSharp.WinForms.ChromiumWebBrowser browser = dialog.Controls.Cast<Control>().SelectMany(c => c.Controls.Cast<Control>())
-                    .OfType<CefSharp.WinForms.ChromiumWebBrowser>().Single();
-                Assert.Equal("https://help.example.com/walls.html", browser.Address);
-            }
-            finally
-            {
-                dialog?.Dispose();
-            }
+                AddEntry(PlugIn(), "InsertStair", "https://help.example.com/stairs.html", false);
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = (Document)CyApp.DocList[CyApp.DocList.Count - 1];
+                CyApp.ActivateView(window.MdiChildren.OfType<IView>().Last(v => v.Document == doc));
+                System.Windows.Forms.Application.DoEvents();
+
+                window.InvokeToolClickEvent(StairConstruction.ResourceHelper.GetGuid("StairConstruction").ToString());
+                window.InvokeToolClickEvent(StairConstruction.ResourceHelper.GetGuid("StairConObject").ToString());
+                window.InvokeToolClickEvent(StairConstruction.ResourceHelper.GetGuid("StairConObjectHow1").ToString());
+
+                Form[] dialogs = HelpDialogs("InsertStair help");
+                try
+                {
+                    Assert.NotEmpty(dialogs);
+                    Assert.All(dialogs, dialog => Assert.Equal("https://help.example.com/stairs.html",
+                        ProgramWindow.AllControls(dialog).OfType<CefSharp.WinForms.ChromiumWebBrowser>().Single().Address));
+                }
+                finally
+                {
+                    foreach (Form dialog in dialogs)
+                        dialog.Dispose();
+                    doc.ToolStack.Pop(CyCore.Tools.Tool.Result.Exit);
+                }
+            });
         }
 
-        /// <summary>No dialog for an entry whose hint the user turned off, nor for a link that is not absolute.</summary>
+        /// <summary>No help window for an entry whose hint the user turned off, nor for a link that is not
+        /// absolute.</summary>
         [Theory]
         [InlineData("SlabTool", "https://help.example.com/slabs.html", true)]
         [InlineData("RoofTool", "roofs.html", false)]
-        public void NoDialogForHiddenEntryOrRelativeLink(string buttonId, string link, bool hidden)
+        public void NoHelpForHiddenEntryOrRelativeLink(string buttonId, string link, bool hidden)
         {
-            Assert.Null(RequestHelp(buttonId, link, hidden));
+            ProgramWindow.Run(window =>
+            {
+                AddEntry(PlugIn(), buttonId, link, hidden);
+                CyApp.ShowHtmlHelp(buttonId, true);
+                Assert.Empty(HelpDialogs(buttonId + " help"));
+            });
         }
     }
 }
