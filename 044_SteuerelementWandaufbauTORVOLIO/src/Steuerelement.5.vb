@@ -478,12 +478,12 @@ Partial Public Class Steuerelement
         Dim pos As Integer = Ausgewaehlte_Schicht(index)
 
         TextBox_Schicht_Bezeichnung.Text = a.Schichtaufbau(index, pos).Material
-        TextBox_Schicht_Dichte.Text = a.Schichtaufbau(index, pos).Dichte
-        TextBox_Schicht_Lambda.Text = a.Schichtaufbau(index, pos).Lambda
-        TextBox_Schicht_C.Text = a.Schichtaufbau(index, pos).CWirk
-        TextBox_Schicht_Dicke.Text = a.Schichtaufbau(index, pos).Dicke
-        TextBox_Schicht_MueMin.Text = a.Schichtaufbau(index, pos).MueMin
-        TextBox_Schicht_MueMax.Text = a.Schichtaufbau(index, pos).MueMax
+        TextBox_Schicht_Dichte.Value = Math.Min(CDec(a.Schichtaufbau(index, pos).Dichte), TextBox_Schicht_Dichte.Maximum)
+        TextBox_Schicht_Lambda.Value = Math.Min(CDec(a.Schichtaufbau(index, pos).Lambda), TextBox_Schicht_Lambda.Maximum)
+        TextBox_Schicht_C.Value = Math.Min(CDec(a.Schichtaufbau(index, pos).CWirk), TextBox_Schicht_C.Maximum)
+        TextBox_Schicht_Dicke.Value = Math.Min(CDec(a.Schichtaufbau(index, pos).Dicke), TextBox_Schicht_Dicke.Maximum)
+        TextBox_Schicht_MueMin.Value = Math.Min(CDec(a.Schichtaufbau(index, pos).MueMin), TextBox_Schicht_MueMin.Maximum)
+        TextBox_Schicht_MueMax.Value = Math.Min(CDec(a.Schichtaufbau(index, pos).MueMax), TextBox_Schicht_MueMax.Maximum)
         For n As Integer = 0 To Combo_Schicht_Schraffur.Items.Count - 1
             If GetItemData(Combo_Schicht_Schraffur, n) = a.Schichtaufbau(index, pos).Muster Then
                 Combo_Schicht_Schraffur.SelectedIndex = n

@@ -35,14 +35,22 @@ Public Class SchichtTests
             Assert.Equal("Beton", s.Schicht_Material(1, 1))
             Assert.Equal(1 / (0.13 + 0.04 + 0.2 / 2.1), s.UWert, 2)
 
-            ' Edit: the box shows the layer of the selected row; OK writes the change back.
+            ' Edit: the box shows the layer of the selected row; the user changes thickness, density and lambda,
+            ' OK writes what the boxes show back (the untouched ones too) and the U value follows.
             Feld(s, "Schichtentabelle_Schichtbereich_1").Row = 0
             Feld(s, "Button_1_2").PerformClick()
             Assert.Equal("Beton", Feld(s, "TextBox_Schicht_Bezeichnung").Text)
             Feld(s, "TextBox_Schicht_Dicke").Value = 0.3D
+            Feld(s, "TextBox_Schicht_Dichte").Value = 2200D
+            Feld(s, "TextBox_Schicht_Lambda").Value = 1.6D
             Feld(s, "Button_Schicht_OK").PerformClick()
             Assert.Equal(0.3F, s.Schicht_Dicke(1, 1))
-            Assert.Equal(1 / (0.13 + 0.04 + 0.3 / 2.1), s.UWert, 2)
+            Assert.Equal(2200.0F, s.Schicht_Dichte(1, 1))
+            Assert.Equal(1.6F, s.Schicht_Lambda(1, 1))
+            Assert.Equal(1.0F, s.Schicht_CWirk(1, 1))
+            Assert.Equal(70.0F, s.Schicht_MueMin(1, 1))
+            Assert.Equal(150.0F, s.Schicht_MueMax(1, 1))
+            Assert.Equal(1 / (0.13 + 0.04 + 0.3 / 1.6), s.UWert, 2)
 
             ' Remove: the slot is empty again.
             Feld(s, "Button_1_3").PerformClick()
