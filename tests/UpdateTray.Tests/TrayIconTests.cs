@@ -1,22 +1,142 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
 using System.Reflection;
+using System.Threading;
 using System.Windows.Forms;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Update;
 using Xunit;
 
 namespace Brivelin.UpdateTray.Tests
 {
+    /// <summary>The update tray program: its icon and its "Update status..." command, with the update address of the
+    /// version resources (the folder "Updates" beside the program, here the test's folder) holding an update or
+    /// none.</summary>
     public class TrayIconTests
     {
-        /// <summary>Started, the tray sets up the update manager and names its icon after the program.</summary>
-        [Fact]
-        public void LoadNamesTheIconAfterTheProgram()
+        static readonly string updates = Path.GetFullPath("Updates");
+
+        static T Member<T>(TrayIcon tray, string name) =>
+            (T)typeof(TrayIcon).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(tray);
+
+        /// <summary>A machine where no update was fetched before (the tray started) and the update folder holds
+        /// the given files.</summary>
+        static void Arrange(params string[] files)
         {
-            using (TrayIcon tray = new TrayIcon())
+            if (Directory.Exists(updates))
+                Directory.Delete(updates, true);
+            Directory.CreateDirectory(updates);
+            foreach (string file in files)
+                File.WriteAllText(Path.Combine(updates, file), file);
+            foreach (string state in new[] { "latest.info", "status.xml" })
+                File.Delete(Path.Combine(GlobalConfig.UpdatePath, state));
+        }
+
+        /// <summary>Clicks "Update status..." and answers each box that comes up with Cancel or OK; returns the
+        /// boxes' titles and the entries they list.</summary>
+        static List<string> UpdateStatus(TrayIcon tray)
+        {
+            List<string> shown = new List<string>();
+            System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
+            user.Tick += (s, e) =>
+            {
+                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.Modal && f.Visible).ToList())
+                {
+                    List<Control> controls = All(box).ToList();
+                    shown.Add(box.Text + ": " + string.Join(", ", controls.OfType<ListBox>().SelectMany(l => l.Items.Cast<object>())));
+                    Button answer = controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "Cancel")
+                        ?? controls.OfType<Button>().First(b => b.Text.Replace("&", "") == "OK");
+                    answer.PerformClick();
+                }
+            };
+            user.Start();
+            try { Member<ToolStripMenuItem>(tray, "toolStripMenuStatus").PerformClick(); }
+            finally { user.Stop(); user.Dispose(); }
+            return shown;
+        }
+
+        /// <summary>Quits the tray as its Exit command does, after taking its icon out of the tray (the test run
+        /// goes on, and Mono's X tray window must not outlive the test).</summary>
+        static void Quit(TrayIcon tray)
+        {
+            Member<NotifyIcon>(tray, "notifyIcon").Visible = false;
+            tray.Dispose();
+        }
+
+        static IEnumerable<Control> All(Control parent) =>
+            parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
+
+        /// <summary>Started, the tray shows its icon named after the program, and its update address is set.</summary>
+        [Fact]
+        public void TheTrayShowsItsIcon()
+        {
+            TrayIcon tray = new TrayIcon();
+            try
             {
                 tray.Show();
                 Application.DoEvents();
-                NotifyIcon icon = (NotifyIcon)typeof(TrayIcon).GetField("notifyIcon", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(tray);
-                Assert.Equal(Torvolio.PrilaZo.VersionResources.Caption + " - update status", icon.Text);
+                NotifyIcon icon = Member<NotifyIcon>(tray, "notifyIcon");
+                Assert.True(icon.Visible);
+                Assert.Equal(VersionResources.Caption + " - update status", icon.Text);
+                Assert.True(UpdateManager.IsAvailable);
             }
+            finally { Quit(tray); }
+        }
+
+        /// <summary>The update folder offers an update: the program's check fetches the update info, the user
+        /// confirms the component, the transfer service copies it from the folder; "Update status..." then
+        /// reports the download as ready to install.</summary>
+        [Fact]
+        public void UpdateStatusReportsAnUpdateFoundInTheFolder()
+        {
+            TrayIcon tray = new TrayIcon();
+            try
+            {
+                tray.Show();
+                Application.DoEvents();
+                Arrange("Setup.exe");
+                File.WriteAllText(Path.Combine(updates, "UpdateInfo.xml"),
+                    "<UpdateInformation><Category Type=\"Updates\">" +
+                    "<Info Guid=\"{6b3c9f0e-8a51-4a57-9c2e-2f0d1e7a4b10}\" Identifier=\"Torvolio\" Version=\"99.0.0.0\" Name=\"Service pack 99\"" +
+                    " Url=\"" + Path.Combine(updates, "Setup.exe") + "\" Size=\"9\"><Description>Fixes</Description></Info>" +
+                    "</Category></UpdateInformation>");
+
+                UpdateManager.CheckForUpdates(false);
+                UpdateInfo update = UpdateManager.UpdateInformation.Categories.Single().Infos.Single();
+                update.Status.UpdateStatus = UpdateStatusType.Confirmed;
+                UpdateManager.DownloadConfirmedComponents();
+                for (int i = 0; i < 100 && !File.Exists(update.GetLocalPath()); i++)
+                    Thread.Sleep(100);
+
+                List<string> shown = UpdateStatus(tray);
+                Assert.Equal("Setup.exe", File.ReadAllText(update.GetLocalPath()));
+                string box = Assert.Single(shown);
+                Assert.Contains("Service pack 99", box);
+                Assert.Equal(UpdateStatusType.DownloadCompleted,
+                    UpdateManager.UpdateInformation.Categories.Single().Infos.Single().Status.UpdateStatus);
+            }
+            finally { Quit(tray); }
+        }
+
+        /// <summary>An empty update folder: "Update status..." says that there is no update.</summary>
+        [Fact]
+        public void UpdateStatusReportsNoUpdateWhenThereIsNone()
+        {
+            TrayIcon tray = new TrayIcon();
+            try
+            {
+                tray.Show();
+                Application.DoEvents();
+                Arrange();
+                UpdateManager.CheckForUpdates(false);
+
+                List<string> shown = UpdateStatus(tray);
+                Assert.Equal(new[] { "Update manager: " }, shown);
+                Assert.Empty(UpdateManager.UpdateInformation.Categories);
+            }
+            finally { Quit(tray); }
         }
     }
 }
