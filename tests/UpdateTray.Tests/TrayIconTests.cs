@@ -57,12 +57,17 @@ namespace Brivelin.UpdateTray.Tests
             return shown;
         }
 
-        /// <summary>Quits the tray as its Exit command does, after taking its icon out of the tray (the test run
-        /// goes on, and Mono's X tray window must not outlive the test).</summary>
+        /// <summary>Quits the tray after taking its icon out of the tray (the test run goes on, and Mono's X tray
+        /// window must not outlive the test).</summary>
         static void Quit(TrayIcon tray)
         {
             Member<NotifyIcon>(tray, "notifyIcon").Visible = false;
             tray.Dispose();
+            // the machine's update state goes back to none fetched, so the program finds no update of the test
+            foreach (string state in new[] { "latest.info", "status.xml", "Setup.exe" })
+                File.Delete(Path.Combine(GlobalConfig.UpdatePath, state));
+            if (Directory.Exists(updates))
+                Directory.Delete(updates, true);
         }
 
         static IEnumerable<Control> All(Control parent) =>
