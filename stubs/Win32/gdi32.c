@@ -367,3 +367,27 @@ int FillPath(HANDLE hdc)
     d->now.haspath = 0;
     return 1;
 }
+
+/* The OpenGL renderer's window setup: there are no pixel formats here, so ChoosePixelFormat finds
+   none (0), SetPixelFormat and SwapBuffers fail (0), and the renderer gives the window up as it does
+   where no format fits. */
+int ChoosePixelFormat(HANDLE hdc, const void *ppfd)
+{
+    (void)hdc;
+    (void)ppfd;
+    return 0;
+}
+
+int SetPixelFormat(HANDLE hdc, int iPixelFormat, const void *ppfd)
+{
+    (void)hdc;
+    (void)iPixelFormat;
+    (void)ppfd;
+    return 0;
+}
+
+int SwapBuffers(HANDLE hdc)
+{
+    (void)hdc;
+    return 0;
+}

@@ -68,29 +68,28 @@ namespace Torvolio.Tests
                         ui.SetApartmentState(ApartmentState.STA);
                         ui.IsBackground = true;
                         ui.Start();
-                        // The runner unloads the tests' domain at the end: the window's loop ends first, as
-                        // a thread waiting in the X event loop keeps the unload waiting.
-                        AppDomain.CurrentDomain.DomainUnload += (s, e) =>
-                        {
-                            if (window != null && window.IsHandleCreated)
-                                window.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
-                            ui.Join(30000);
-                        };
+                        // Mono does not end a thread that waits in the message loop: the loop is ended when the
+                        // runner unloads the test domain or the process exits.
+                        EventHandler end = (sender, args) => Stop(ui);
+                        AppDomain.CurrentDomain.DomainUnload += end;
+                        AppDomain.CurrentDomain.ProcessExit += end;
                         if (!ready.WaitOne(300000))
                             startFailure = new TimeoutException("the main window did not come up");
-                        // At the end of the run the window's thread leaves its message loop: waiting there for
-                        // window messages it could not be stopped.
-                        AppDomain.CurrentDomain.DomainUnload += (sender, e) =>
-                        {
-                            if (window != null && window.IsHandleCreated)
-                                window.Invoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
-                            ui.Join(10000);
-                        };
                     }
                     if (startFailure != null)
                         throw new Exception("the main window failed to start", startFailure);
                     return window;
                 }
+            }
+        }
+
+        static void Stop(Thread ui)
+        {
+            MDIParent main = window;
+            if (main != null && !main.IsDisposed && ui.IsAlive)
+            {
+                main.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
+                ui.Join(10000);
             }
         }
 
