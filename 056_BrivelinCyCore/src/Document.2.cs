@@ -367,6 +367,11 @@ namespace Torvolio.CyCore
 	/// </summary>
 	public class DocumentDataPage : CyUserDialogPage
 	{
+		public DocumentDataPage()
+		{
+			InitializeComponent();
+		}
+
 		private System.ComponentModel.IContainer components;
 		private System.Windows.Forms.Label lblTooltipActive;
 		private System.Windows.Forms.GroupBox groupBox1;

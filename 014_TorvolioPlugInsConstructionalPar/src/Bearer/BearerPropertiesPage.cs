@@ -19,6 +19,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
   /// </summary>
   public class BearerPropertiesPage : CyUserDialogPage
   {
+    public BearerPropertiesPage()
+    {
+      InitializeComponent();
+    }
+
     private Infragistics.Win.Misc.UltraGroupBox grpDimensions;
 
     private NumericEditor edtWidth;

@@ -20,6 +20,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 	/// </summary>
 	public class SupportPropertyPage : CyUserDialogPage
 	{
+		public SupportPropertyPage()
+		{
+			InitializeComponent();
+		}
+
 		private CyGUI.Drawing.LinePropertiesPreview prvLineProperties;
 		private System.Windows.Forms.GroupBox grpDimensions;
 		private System.Windows.Forms.Label lblHeight;

@@ -10,6 +10,11 @@ namespace Torvolio.CyCore.Settings
 	/// </summary>
 	public class WalkthroughSettingsPage : Torvolio.CyGUI.Base.CyUserDialogPage
 	{
+		public WalkthroughSettingsPage()
+		{
+			InitializeComponent();
+		}
+
 		private System.Windows.Forms.GroupBox groupBox1;
 		private System.Windows.Forms.ComboBox comboBoxMoveForward;
 		private Torvolio.CyGUI.Controls.NumericEditor numericEditorMovementSpeed;

@@ -305,7 +305,9 @@ namespace Torvolio.DalbeNia
 					{
 						env.AddBuilding(build);
 					}
-					// Set ActiveFoil
+					// Set ActiveFoil; a new building gets its first story only after it is inserted, and
+					// AddNewBuilding sets the foil then.
+					if (build.CurrentStory != null)
 					foreach (IView view in doc.Views)
 					{
 						view.ViewMap.ActiveFoil = build.CurrentStory.CurrentFoil;

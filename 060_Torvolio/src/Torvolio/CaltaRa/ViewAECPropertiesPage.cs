@@ -10,6 +10,11 @@ namespace Torvolio.CaltaRa
     /// </summary>
     public class ViewAECPropertiesPage : CyUserDialogPage
     {
+        public ViewAECPropertiesPage()
+        {
+            InitializeComponent();
+        }
+
 	    private System.Windows.Forms.GroupBox grpSpecials;
 	    private System.Windows.Forms.CheckBox chkWithLinesInRoofPitch;
 	    private Torvolio.CyCore.Graphics2D.FillPropertiesPreview fppRoofSurfaceFillProps;

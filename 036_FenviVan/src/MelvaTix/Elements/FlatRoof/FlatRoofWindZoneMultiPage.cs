@@ -16,6 +16,11 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 
     public class FlatRoofWindZoneMultiPage : CyUserDialogPage
 	{
+		public FlatRoofWindZoneMultiPage()
+		{
+			InitializeComponent();
+		}
+
 		private FlatRoofElement      drawControl=null;
 		private FlatRoofWindZoneElement drawPath=null;
 		private FlatRoofWindZonePreviewCrtl previewCrtl = null;

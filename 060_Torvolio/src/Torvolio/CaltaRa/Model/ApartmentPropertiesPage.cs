@@ -20,6 +20,11 @@ namespace Torvolio.CaltaRa.Model
 	/// </summary>
 	public class ApartmentPropertiesPage : CyUserDialogPage
 	{
+		public ApartmentPropertiesPage()
+		{
+			InitializeComponent();
+		}
+
 		private UltraGroupBox grpCommon;
 		private Label lblName;
 		private UltraTextEditor txtName;

@@ -330,8 +330,13 @@ namespace Torvolio.CaltaRa.Model
   /// </summary>
   public class RoomPropertiesPage : CyUserDialogPage
   {
+    public RoomPropertiesPage()
+    {
+      InitializeComponent();
+    }
+
     /// <summary>
-    /// Control fields are created in InitializeComponent. No constructor shown calls it.
+    /// Control fields are created in InitializeComponent, which the constructor calls.
     /// </summary>
     private UltraGroupBox groupApartment;
     private ComboBox cboApartments;

@@ -17,6 +17,11 @@ namespace Torvolio.CaltaRa.Model
 	/// </summary>
 	public class BuildingPropertiesPage : CyUserDialogPage
 	{
+		public BuildingPropertiesPage()
+		{
+			InitializeComponent();
+		}
+
         private Infragistics.Win.Misc.UltraGroupBox grpBuilding;
         private System.Windows.Forms.Label lblName;
         private System.Windows.Forms.CheckBox chkClipAgainstTerrain;

@@ -7,6 +7,11 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 {
     public partial class CorrugatedSheetCladdingPage : CyUserDialogPage
     {
+        public CorrugatedSheetCladdingPage()
+        {
+            InitializeComponent();
+        }
+
         /// <summary>
         /// Sealed so no derived page can change how the page title is read or written; the value is
         /// only passed through to the base.

@@ -8,6 +8,11 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 {
     public partial class StandingSeamCladdingPage : CyUserDialogPage
     {
+        public StandingSeamCladdingPage()
+        {
+            InitializeComponent();
+        }
+
         /// <summary>
         /// Sealed so no derived page can change how the page title is read or written; the value is
         /// only passed through to the base.

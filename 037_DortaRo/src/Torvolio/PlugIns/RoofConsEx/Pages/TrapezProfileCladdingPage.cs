@@ -7,6 +7,11 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 {
     public class TrapezProfileCladdingPage : CyUserDialogPage
     {
+        public TrapezProfileCladdingPage()
+        {
+            InitializeComponent();
+        }
+
         public override void OnPageActivated(CyDialogPageContainer sender, CyPageSelectionEventArgs psea)
         {
             base.OnPageActivated(sender, psea);

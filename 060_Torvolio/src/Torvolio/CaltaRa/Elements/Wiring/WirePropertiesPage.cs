@@ -12,6 +12,11 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 	/// </summary>
 	public partial class WirePropertiesPage : CyUserDialogPage
 	{
+		public WirePropertiesPage()
+		{
+			InitializeComponent();
+		}
+
 		#region overrides
 
 		/// <summary>
