@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		    CreateRailing();
 		    return Result.Done ;
 		    }
-		return Result.Point;
+		return Result.GoOn;
 		}
 
 	    /// <summary>

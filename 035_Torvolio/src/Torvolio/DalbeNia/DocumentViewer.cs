@@ -301,7 +301,8 @@ namespace Torvolio.DalbeNia
 				if (build != null)
 				{
 					BEnvironment env = build.Parent as BEnvironment;
-					if (env != null)
+					// Adds the building only if the environment does not hold it yet, as for stories.
+					if (env != null && !env.Buildings.Contains(build))
 					{
 						env.AddBuilding(build);
 					}
