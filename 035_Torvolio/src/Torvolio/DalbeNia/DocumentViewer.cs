@@ -301,11 +301,14 @@ namespace Torvolio.DalbeNia
 				if (build != null)
 				{
 					BEnvironment env = build.Parent as BEnvironment;
-					if (env != null)
+					// Adds the building only if the environment does not hold it yet, as for stories.
+					if (env != null && !env.Buildings.Contains(build))
 					{
 						env.AddBuilding(build);
 					}
-					// Set ActiveFoil
+					// Set ActiveFoil; a new building gets its first story only after it is inserted, and
+					// AddNewBuilding sets the foil then.
+					if (build.CurrentStory != null)
 					foreach (IView view in doc.Views)
 					{
 						view.ViewMap.ActiveFoil = build.CurrentStory.CurrentFoil;
