@@ -54,8 +54,7 @@ namespace Torvolio.ZenlaFen.Tests
                         catch (Exception e)
                         {
                             for (Exception inner = e; inner != null; inner = inner.InnerException)
-                                // The report pages' ReportDataControl resources come with the report dialogs' own work.
-                                if (inner is MissingManifestResourceException && !inner.Message.Contains("ReportDataControl.resources"))
+                                if (inner is MissingManifestResourceException)
                                 {
                                     missing.Add(type.FullName + ": " + inner.Message);
                                     break;
