@@ -15,6 +15,7 @@ using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Serialization;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyCore.V2D;
+using static Torvolio.CyCore.ViewMan2D;
 using Torvolio.CyCore.Views;
 using Torvolio.CyGUI;
 using Torvolio.CyGUI.Base;

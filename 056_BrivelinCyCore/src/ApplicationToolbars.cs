@@ -15,5 +15,6 @@ namespace Torvolio.CyCore
 		ToolBar3G,
 		View,
 		View3D,
+		Type4,
 	}
 }

@@ -1642,6 +1642,36 @@ namespace Torvolio.CyCore
 				}
 			}
 
+		/// <summary>
+		/// The view map that an update of all views reaches first (null without one): tools that work out what
+		/// lies under the cursor do it once per cursor move, for this map.
+		/// </summary>
+		public IViewMap FirstUpdatViewMap
+			{
+			get
+				{
+				foreach (ViewMan viewMan in this.viewManContainer)
+					{
+					foreach (IViewMap map in viewMan)
+						{
+						return map;
+						}
+					}
+				return null;
+				}
+			}
+
+		/// <summary>
+		/// Checks that <paramref name="count"/> more objects of a type stay within what the program's edition allows
+		/// in one document; past it, throws a BaseUserException (with <paramref name="throwException"/>) or answers
+		/// false. No edition of this program names such a limit (neither its version nor its licence data holds
+		/// one), so every count is within it.
+		/// </summary>
+		public bool CheckBaseObjectLimit(Type type, bool throwException, int count)
+			{
+			return true;
+			}
+
 		public virtual void AddViewMan(ViewMan viewMan)
 			{
 			if (viewMan == null)

@@ -7,7 +7,7 @@ namespace Torvolio.CyCore
 	/// single-axis values combine into the general ones (Move = MoveX | MoveY | MoveZ...).
 	/// </summary>
 	[Flags]
-	public enum Modifications
+	public enum Modifications : long
 	{
 		None = 0,
 		MoveX = 1 << 0,
@@ -39,6 +39,11 @@ namespace Torvolio.CyCore
 		MakeCalculatable = 1 << 26,
 		Recalculate = 1 << 27,
 		UpdateView = 1 << 28,
+		DistributeX = 1L << 29,
+		DistributeY = 1L << 30,
+		StretchPropagate = 1L << 31,
+		Contour = 1L << 32,
+		SharableModifications = 1L << 33,
 		TranslateXY = MoveX | MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,

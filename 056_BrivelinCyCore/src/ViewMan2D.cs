@@ -38,7 +38,8 @@ namespace Torvolio.CyCore
 		{
 			MeshObjectsExact = 1,
 			MeshObjectsContour = 2,
-			HiddenLineSection = 4
+			HiddenLineSection = 4,
+			SchemaAndDrawing = 8
 		}
 
 

@@ -79,6 +79,15 @@ namespace Torvolio.CyCore.V2D
 		VisibleInLinework = 1L << 53,
 		VisisbleInFill = 1L << 56,
 		XY = 1L << 60,
+		// The flags that only the solar plants plug-in passes and that no code reads (not copied, extents by
+		// distance, constant line properties, not clippable, try the camera, cached transformed coordinates) share
+		// the one bit left: the 64 bits of the flags word are taken.
+		NoCopy = 1L << 61,
+		DistanceExtents = 1L << 61,
+		ConstLineProps = 1L << 61,
+		NotClippable = 1L << 61,
+		TryCam = 1L << 61,
+		CacheTransformCoordinates = 1L << 61,
 		All = ~None,
 		Default = Visible | Selectable | Snapable,
 		DefaultFlags = Default,

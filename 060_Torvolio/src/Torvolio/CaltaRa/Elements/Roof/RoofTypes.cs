@@ -92,7 +92,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
         battens = 1,
         couplingPurlin = 2,
         trapezProfile = 3,
-        couplingPurlinDivideAxis = 4
+        couplingPurlinDivideAxis = 4,
+        NONE = 5,
+        BOTH = 6
     }
     public enum eSupportingPoint
     {

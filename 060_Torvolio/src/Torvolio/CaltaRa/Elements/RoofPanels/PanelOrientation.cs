@@ -13,6 +13,11 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         /// <summary>
         /// Querformat
         /// </summary>
-        Landscape = 2
+        Landscape = 2,
+
+        /// <summary>
+        /// The orientation that fits the roof best
+        /// </summary>
+        Fit = 3
     }
 }
