@@ -85,7 +85,7 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref settingsMenuEntries);
           if (this.mainToolbar.Tools["Settings"] is PopupMenuTool ps)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.Settings)
+            if (menuEntry.SubCategory == SubMenuCategories.Settings || menuEntry.SubCategory == SubMenuCategories.ConfigPlugIn)
             {
               p_popupMenu       = ps;
               p_addFirstInGroup = settingsMenuEntries.Count == 1;

@@ -185,7 +185,7 @@ namespace Torvolio.ZenlaFen
 
         UltraToolbar tb = null;
 
-        // Only these five toolbars are accepted. Any other value returns silently, and the finally
+        // Only these six toolbars are accepted. Any other value returns silently, and the finally
         // block still calls EndToolbarUpdate.
         if (toolBar == ApplicationToolbars.StandardTools)
         {
@@ -206,6 +206,10 @@ namespace Torvolio.ZenlaFen
         else if (toolBar == ApplicationToolbars.SimplePlugIn)
         {
           tb = toolbarsManager.Toolbars["SimplePlugIn"];
+        } //if
+        else if (toolBar == ApplicationToolbars.View)
+        {
+          tb = viewToolbar;
         } //if
         if (tb == null)
           return;

@@ -21,11 +21,11 @@ namespace Torvolio.ZenlaFen
         {
             ToolBase tool;
             Appearance appearance = new Appearance();
-            if (toolsData.ToolType == ToolsData.TypeOfTool.StateButton)
+            if (toolsData.ToolType == ToolsData.TypeOfTool.StateButton || toolsData.ToolType == ToolsData.TypeOfTool.SpecializedTool)
                 tool = new StateButtonTool(toolsData.ToolID.ToString());
-            else if (toolsData.ToolType == ToolsData.TypeOfTool.Button)
+            else if (IsPushButton(toolsData.ToolType))
                 tool = new ButtonTool(toolsData.ToolID.ToString());
-            else if (toolsData.ToolType == ToolsData.TypeOfTool.PopUpMenu)
+            else if (IsPopUpMenu(toolsData.ToolType))
             {
                 tool = new PopupMenuTool(toolsData.ToolID.ToString()) {DropDownArrowStyle = DropDownArrowStyle.SegmentedStateButton};
             }
@@ -65,7 +65,7 @@ namespace Torvolio.ZenlaFen
                     rbgGroup = ribbonTabPage.Groups[toolsData.RibbonGroup.ToString()];
                 else
                     rbgGroup = ribbonTabPage.Groups[ribbonGroup];
-                if (toolsData.RibbonToolType == ToolsData.TypeOfTool.PopUpMenu)
+                if (IsPopUpMenu(toolsData.RibbonToolType))
                 {
                     // The mirror key is the tab key plus the tool key, for example tab key "Home"
                     // and tool ID 12 give "Home12". This keeps it apart from the main-toolbar tool
@@ -84,12 +84,14 @@ namespace Torvolio.ZenlaFen
                 }
             }
 
-            if (toolsData.ToolType == ToolsData.TypeOfTool.PopUpMenu && toolsData.SubOrHowTools != null)
+            if (IsPopUpMenu(toolsData.ToolType) && toolsData.SubOrHowTools != null)
             {
                 foreach (ToolsData dataTool in toolsData.SubOrHowTools)
                 {
                     Appearance childPuApperance = new Appearance();
-                    if (ribbonTabPage != null && dataTool.SubOrHowTools != null && dataTool.SubOrHowTools.Count > 0)
+                    // The ribbon copy of a child popup goes into the ribbon copy of the menu; a tab without the
+                    // group has none.
+                    if (mirrorTool != null && dataTool.SubOrHowTools != null && dataTool.SubOrHowTools.Count > 0)
                     {
                         childPopUpTool = new PopupMenuTool(ribbonTabPage.Key + dataTool.ToolID.ToString());
                         childPuApperance.Image = imgList.Images[dataTool.ToolImageIndex];
@@ -106,11 +108,11 @@ namespace Torvolio.ZenlaFen
                     // under several popups with one shared state.
                     if (!toolbarsManager.Tools.Exists(dataTool.ToolID.ToString()))
                     {
-                        if (dataTool.ToolType == ToolsData.TypeOfTool.StateButton)
+                        if (dataTool.ToolType == ToolsData.TypeOfTool.StateButton || dataTool.ToolType == ToolsData.TypeOfTool.SpecializedTool)
                             childTool = new StateButtonTool(dataTool.ToolID.ToString());
-                        else if (dataTool.ToolType == ToolsData.TypeOfTool.Button)
+                        else if (IsPushButton(dataTool.ToolType))
                             childTool = new ButtonTool(dataTool.ToolID.ToString());
-                        else if (dataTool.ToolType == ToolsData.TypeOfTool.PopUpMenu)
+                        else if (IsPopUpMenu(dataTool.ToolType))
                             childTool = new PopupMenuTool(dataTool.ToolID.ToString());
                         else
                         {
@@ -152,6 +154,25 @@ namespace Torvolio.ZenlaFen
             {
                 RibbonTabAddExistingTool(tool.Key, ribbonTab.ToString(), ribbonGroup);
             }
+        }
+
+
+        /// <summary>
+        /// The kinds the window shows as a push button: Button, and the plain Tool, Simple and SimpleTool
+        /// of the Brivelin window (its Command and Simple make a ButtonTool).
+        /// </summary>
+        private static bool IsPushButton(ToolsData.TypeOfTool kind)
+        {
+            return kind == ToolsData.TypeOfTool.Button || kind == ToolsData.TypeOfTool.Tool || kind == ToolsData.TypeOfTool.Simple || kind == ToolsData.TypeOfTool.SimpleTool;
+        }
+
+        /// <summary>
+        /// The kinds the window shows as a popup menu of their sub tools: PopUpMenu, and the category tool
+        /// SimpleToolObject.
+        /// </summary>
+        private static bool IsPopUpMenu(ToolsData.TypeOfTool kind)
+        {
+            return kind == ToolsData.TypeOfTool.PopUpMenu || kind == ToolsData.TypeOfTool.SimpleToolObject;
         }
 
 
@@ -291,11 +312,11 @@ namespace Torvolio.ZenlaFen
         {
             ToolBase newTool;
             Appearance appearance = new Appearance();
-            if (toolsData.ToolType == ToolsData.TypeOfTool.StateButton)
+            if (toolsData.ToolType == ToolsData.TypeOfTool.StateButton || toolsData.ToolType == ToolsData.TypeOfTool.SpecializedTool)
                 newTool = new StateButtonTool(toolsData.ToolID.ToString());
-            else if (toolsData.ToolType == ToolsData.TypeOfTool.Button)
+            else if (IsPushButton(toolsData.ToolType))
                 newTool = new ButtonTool(toolsData.ToolID.ToString());
-            else if (toolsData.ToolType == ToolsData.TypeOfTool.PopUpMenu)
+            else if (IsPopUpMenu(toolsData.ToolType))
                 newTool = new PopupMenuTool(toolsData.ToolID.ToString());
             else
                 return;

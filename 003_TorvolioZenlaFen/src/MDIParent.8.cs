@@ -152,7 +152,7 @@ namespace Torvolio.ZenlaFen
                             {
                                 // Tools of these two types take the right click themselves. A
                                 // Category tool hands it on to its selected child.
-                                if (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.ToolsOnly || toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.FormOnly)
+                                if (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.ToolsOnly || toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.FormOnly || toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.Tool)
                                 {
                                     if (null != toolData.ToolRightClickHandler)
                                         this.InvokeToolClick(toolData.ToolRightClickHandler, activeView, System.Guid.Empty, category, toolData);
@@ -160,7 +160,7 @@ namespace Torvolio.ZenlaFen
                                         this.ShowRightClickError(toolData, category);
                                     return;
                                 }
-                                else if (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool)
+                                else if (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool || toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.SimpleToolObject)
                                 {
                                     // The checked state button inside the category popup is the
                                     // selected sub-tool. A category tool that is not a popup
@@ -503,7 +503,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // A Category tool clicked under its bare guid key is treated as a click on
                         // its selected sub-tool.
-                        if (null == subToolData && toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool
+                        if (null == subToolData && (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool || toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.SimpleToolObject)
                             && toolData.ToolID.ToString() == clickedTool.Key && null != toolData.SubOrHowTools)
                         {
                             // If no child button is checked, the lookup below uses Guid.Empty.

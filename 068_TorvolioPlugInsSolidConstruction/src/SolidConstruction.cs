@@ -146,6 +146,8 @@ namespace Torvolio.PlugIns.SolidConstruction
 		{
 			ToolsData toolsData = new ToolsData(ResourceHelper.GetGuid(key));
 			toolsData.ToolType = ToolsData.TypeOfTool.Menu;
+			// The handlers tell the tools apart by the guid they are handed: the window hands them the tool's own.
+			toolsData.UseIdAsParentId = true;
 			toolsData.ToolName = toolName;
 			toolsData.ToolTipText = toolName;
 			toolsData.ToolImageIndex = imageIndex;

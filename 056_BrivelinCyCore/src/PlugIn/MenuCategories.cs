@@ -6,7 +6,8 @@ namespace Torvolio.CyCore.PlugIn
 	public enum MenuCategories
 	{
 		File,
-		Output,
+		// the item list 2D plug-in hands its list entry as (MenuCategories)60 with (SubMenuCategories)610
+		Output = 60,
 		View,
 		Settings,
 		SettingsMenu,

@@ -13,7 +13,8 @@ namespace Torvolio.CyCore.PlugIn
 		Output3DOutput,
 		OutputBatch,
 		OutputCNC,
-		OutputLists,
+		// the list entries of the Output menu; the item list 2D plug-in hands its entry by this value
+		OutputLists = 610,
 		OutputReports,
 		OutputRoombook,
 		ViewForms,

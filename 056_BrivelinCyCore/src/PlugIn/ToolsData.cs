@@ -18,8 +18,6 @@ namespace Torvolio.CyCore.PlugIn
 		public enum TypeOfTool
 		{
 			Button = 1,
-			// the plain tool (the ToolsData default): the Brivelin window takes it with Command, a push button
-			Tool = Button,
 			// the core's name of a push button (its select, delete, close-views and new-view tools); the window builds Button
 			PushButton = Button,
 			StateButton = 3,
@@ -29,14 +27,10 @@ namespace Torvolio.CyCore.PlugIn
 			ButtonWithoutState = Button,
 			// a toggle of a toolbar (on/off): a state button of the window
 			ToggleSingle = StateButton,
-			// a push button under the Brivelin window's name (the C1 assistant's tools)
-			Simple = Button,
 			Popup = 9,
 			// one kind under the names its callers give it (the window reads Menu, PopupMenu and PopUpMenu alike)
 			PopupMenu = PopUpMenu,
 			PopUpMenu = 11,
-			// the solar plug-in's ribbon menu of hole tools (handed to RibbonToolAddPopupMenu): a popup menu
-			Exclusive = PopUpMenu,
 			Menu = PopUpMenu,
 			MenuWithSubTools = 13,
 			Submenu,
@@ -50,6 +44,8 @@ namespace Torvolio.CyCore.PlugIn
 			AssignedToMenu,
 			// a popup menu whose checked state button is its selected sub tool
 			CategoryTool = PopUpMenu,
+			// a tool placing an object of a base object type, or one of its kinds or how tools (the constructional
+			// parts' tools, SubTool in its Brivelin twin): a state button, its checked state the chosen kind and how
 			SpecializedTool = 22,
 			// a tool that places an object of a base object type, and its how tools: a state button
 			BaseObject = StateButton,
@@ -59,13 +55,24 @@ namespace Torvolio.CyCore.PlugIn
 			NonLocking,
 			// a tool that waits for clicks in the view: a state button of the window
 			MouseClick = StateButton,
+			// a category tool whose kinds are chosen in its popup (the constructional parts' wall, ceiling,
+			// window... tools, CategoryTool in its Brivelin twin): a popup menu handled as CategoryTool
 			SimpleToolObject = 28,
 			// the terrain plug-in's object and how tools (they start drawing tools): a state button
 			TYPE_2 = StateButton,
 			/// <summary>A tool that starts tools only (it takes its right click itself).</summary>
 			ToolsOnly = 30,
 			/// <summary>A tool that opens a form only (it takes its right click itself).</summary>
-			FormOnly
+			FormOnly,
+			/// <summary>The plain tool (the ToolsData default): a push button that takes its right click itself, as
+			/// the Brivelin window treats it with Command.</summary>
+			Tool,
+			/// <summary>A push button of the Brivelin window.</summary>
+			Simple,
+			/// <summary>The C1 assistant's project tools: a push button.</summary>
+			SimpleTool,
+			/// <summary>The solar plug-in's ribbon menu of hole tools (handed to RibbonToolAddPopupMenu).</summary>
+			Exclusive
 		}
 
 		/// <summary>

@@ -105,14 +105,18 @@ namespace Infragistics.Win.UltraWinToolbars
 
         public PopupMenuTool(string key) : base(key) { tools = new ToolsCollection(this); }
 
-        /// <summary>The tools of the menu: those of the root tool, unless this instance holds its own.</summary>
+        /// <summary>The tools of the menu: those of the root tool, unless this instance holds its own. Reached
+        /// through an instance (a submenu placed in a menu), the root's tools are owned by that instance, so that
+        /// their OwningMenu leads up through the menus they are shown in.</summary>
         public ToolsCollection Tools
         {
             get
             {
                 if (tools.Count > 0) return tools;
                 var root = Root as PopupMenuTool;
-                return root == null || ReferenceEquals(root, this) ? tools : root.tools;
+                if (root == null || ReferenceEquals(root, this)) return tools;
+                foreach (ToolBase tool in root.tools) tool.owner = this;
+                return root.tools;
             }
         }
 

@@ -136,7 +136,7 @@ Namespace Global.Brivelin.Plugins.Projektverwaltung
 
             Dim toolData As New ToolsData(Guid2)
             toolData.ToolName = "Dynamischer Wärmebrückenkatalog"
-            toolData.ToolType = CyCore.PlugIn.ToolsData.TypeOfTool.Simple
+            toolData.ToolType = CyCore.PlugIn.ToolsData.TypeOfTool.simpleTool
             toolData.ToolImageIndex = ImageProjekt
             toolData.ToolTipText = toolData.ToolName
             toolData.SubOrHowTools = New ToolsDataList()
@@ -145,7 +145,7 @@ Namespace Global.Brivelin.Plugins.Projektverwaltung
             catToolData.CategoryTools.Add(toolData)
             Dim toolData5 As New ToolsData(Guid5)
             toolData5.ToolName = "DIN 4108 - Beiblatt 2"
-            toolData5.ToolType = ToolsData.TypeOfTool.Simple
+            toolData5.ToolType = ToolsData.TypeOfTool.simpleTool
             toolData5.ToolImageIndex = ImageBB2
             toolData5.ToolTipText = toolData5.ToolName
             toolData5.SubOrHowTools = New ToolsDataList()

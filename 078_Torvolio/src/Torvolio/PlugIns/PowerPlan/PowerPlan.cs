@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			catTools.CategoryTools = new ToolsDataList();
 			ToolsData toolPowerWizard = new ToolsData(new Guid(Resources.guidElectricalWizard));
 			toolPowerWizard.ToolName = Resources.strEquipRooms;
-			toolPowerWizard.ToolType = ToolsData.TypeOfTool.Button;
+			toolPowerWizard.ToolType = ToolsData.TypeOfTool.Tool;
 			toolPowerWizard.ToolImageIndex = iPowerOutlet;
 			toolPowerWizard.ToolTipText = toolPowerWizard.ToolName;
 			toolPowerWizard.SubOrHowTools = new ToolsDataList();
