@@ -561,8 +561,8 @@ namespace Torvolio.ZenlaFen
           }
         }
       }
-      // If the group is missing, the tool is registered but placed nowhere on the ribbon.
-      if (p_tab.Groups.Exists(ribbonGroup))
+      // If the tab or the group is missing, the tool is registered but placed nowhere on the ribbon.
+      if (p_tab != null && p_tab.Groups.Exists(ribbonGroup))
       {
         p_tab.Groups[ribbonGroup].Tools.AddTool(p_tool.Key);
       }

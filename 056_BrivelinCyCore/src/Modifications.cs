@@ -7,7 +7,7 @@ namespace Torvolio.CyCore
 	/// single-axis values combine into the general ones (Move = MoveX | MoveY | MoveZ...).
 	/// </summary>
 	[Flags]
-	public enum Modifications : long
+	public enum Modifications
 	{
 		None = 0,
 		MoveX = 1 << 0,
@@ -39,11 +39,9 @@ namespace Torvolio.CyCore
 		MakeCalculatable = 1 << 26,
 		Recalculate = 1 << 27,
 		UpdateView = 1 << 28,
-		DistributeX = 1L << 29,
-		DistributeY = 1L << 30,
-		StretchPropagate = 1L << 31,
-		Contour = 1L << 32,
-		SharableModifications = 1L << 33,
+		DistributeX = 1 << 29,
+		DistributeY = 1 << 30,
+		StretchPropagate = 1 << 31,
 		TranslateXY = MoveX | MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,
@@ -57,6 +55,10 @@ namespace Torvolio.CyCore
 		MirrorAble = Mirror,
 		CanBeMirrored = Mirror,
 		Resized = Resize,
+		// the modifications that act across several objects at once (distributing them, a stretch that carries on
+		// to the neighbours), and those that change an object's outline
+		SharableModifications = DistributeX | DistributeY | StretchPropagate,
+		Contour = MoveVertex | Stretch | StretchPropagate,
 		TransformMask = Move | Rotate | RotateInViewPlane | Mirror | MirrowX | MirrowY | Transform | Scale,
 		All = ~None,
 	}
