@@ -17,6 +17,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         [Fact]
         public void Explore()
         {
+            output.WriteLine("startup " + System.Windows.Forms.Application.StartupPath);
             ProgramWindow.Run(window =>
             {
                 foreach (var e in CyApp.PlugInHost.LoadErrors) output.WriteLine("load error: " + e);
