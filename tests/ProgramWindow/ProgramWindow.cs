@@ -68,6 +68,14 @@ namespace Torvolio.Tests
                         ui.SetApartmentState(ApartmentState.STA);
                         ui.IsBackground = true;
                         ui.Start();
+                        // The runner unloads the tests' domain at the end: the window's loop ends first, as
+                        // a thread waiting in the X event loop keeps the unload waiting.
+                        AppDomain.CurrentDomain.DomainUnload += (s, e) =>
+                        {
+                            if (window != null && window.IsHandleCreated)
+                                window.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread);
+                            ui.Join(30000);
+                        };
                         if (!ready.WaitOne(300000))
                             startFailure = new TimeoutException("the main window did not come up");
                     }
@@ -141,6 +149,20 @@ namespace Torvolio.Tests
             try { action(); }
             finally { user.Stop(); user.Dispose(); }
             return answered;
+        }
+
+        /// <summary>Answers a form as a user does: the program's file dialog shows the folder, gets the file name
+        /// typed in and is confirmed; any other form is confirmed with its accept button or its "OK" button.</summary>
+        public static Button Confirm(Form form, string folder = null, string fileName = null)
+        {
+            List<Control> controls = AllControls(form).ToList();
+            Torvolio.CyGUI.Controls.CatalogListView files = controls.OfType<Torvolio.CyGUI.Controls.CatalogListView>().FirstOrDefault();
+            if (files != null && fileName != null)
+            {
+                files.CurrentPath = folder;
+                controls.OfType<Torvolio.CyGUI.Controls.AutoCompleteComboBox>().Single().Text = fileName;
+            }
+            return form.AcceptButton as Button ?? controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
         }
 
         /// <summary>Feeds a point to the active document's current tool as the view does, through the tool's own
