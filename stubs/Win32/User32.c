@@ -113,6 +113,8 @@ int ReleaseDC(void *hWnd, void *hDC)
     if (!dc || dc->hwnd != hWnd) return 0;
     free(dc);
     return 1;
+}
+
 /* The calling thread's active window: the program's forms are Mono's, not Win32 windows, so there
    is none (NULL), which callers take as "no owner window". */
 void *GetActiveWindow(void)

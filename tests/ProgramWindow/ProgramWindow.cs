@@ -88,7 +88,11 @@ namespace Torvolio.Tests
 
         static MDIParent Start()
         {
-            // The start as MDIParent.Main runs it before it builds the window.
+            // The start as MDIParent.Main runs it before it builds the window: its error handler takes the
+            // exceptions raised on the UI thread (it logs them and reanimates the views).
+            Type errorHandler = typeof(MDIParent).Assembly.GetType("ErrorHandling.ErrorHandler", true);
+            System.Windows.Forms.Application.ThreadException += (ThreadExceptionEventHandler)Delegate.CreateDelegate(
+                typeof(ThreadExceptionEventHandler), Activator.CreateInstance(errorHandler, true), "OnThreadException");
             Torvolio.PrilaZo.GlobalConfig.Initialize();
             Torvolio.PrilaZo.VersionResources.Initialize();
             Torvolio.PrilaZo.IO.IOManager.Initialize();
@@ -114,8 +118,10 @@ namespace Torvolio.Tests
             System.Windows.Forms.Application.DoEvents();
             MDIParent main = new MDIParent();
             main.StartPosition = FormStartPosition.CenterScreen;
-            // The first show reports plug-ins that failed to load and expired trials in modal boxes: OK them.
-            Answering("OK", main.Show);
+            // The first show reports plug-ins that failed to load and expired trials in modal boxes: OK them; the
+            // start wizard is closed (its cancel button).
+            Answering(form => form.Controls.Cast<Control>().Concat(AllControls(form)).OfType<Button>()
+                .FirstOrDefault(b => b.Text.Replace("&", "") == "OK") ?? form.CancelButton as Button, main.Show);
             System.Windows.Forms.Application.DoEvents();
             return main;
         }
