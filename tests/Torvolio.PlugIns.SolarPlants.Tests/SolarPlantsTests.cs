@@ -1,32 +1,46 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using Infragistics.Win.UltraWinToolbars;
 using Torvolio.Tests;
 using Xunit;
-using Xunit.Abstractions;
 using CyApp = Torvolio.CyCore.Application;
 
 namespace Torvolio.PlugIns.SolarPlants.Tests
 {
     public class SolarPlantsTests
     {
-        readonly ITestOutputHelper output;
-        public SolarPlantsTests(ITestOutputHelper output) { this.output = output; }
-
-        [Fact]
-        public void Explore()
+        /// <summary>The value a yield dialog shows in the numeric field of the given name.</summary>
+        static string Shown(Form form, string field)
         {
-            output.WriteLine("startup " + System.Windows.Forms.Application.StartupPath);
+            Control editor = ProgramWindow.AllControls(form).Single(c => c.Name == field);
+            return ProgramWindow.AllControls(editor).OfType<TextBox>().Single().Text;
+        }
+
+        /// <summary>The evaluation tool clicked in the window on a new document: the plug-in, initialized in the
+        /// window, computes the document's solar yield and shows it in its dialog (no modules: no energy, no
+        /// peak power); confirmed, the empty yield data is not left in the document.</summary>
+        [Fact]
+        public void EvaluationToolShowsTheComputedYield()
+        {
             ProgramWindow.Run(window =>
             {
-                foreach (var e in CyApp.PlugInHost.LoadErrors) output.WriteLine("load error: " + e);
+                Assert.DoesNotContain(CyApp.PlugInHost.LoadErrors, e => e.Contains("Torvolio.PlugIns.SolarPlants.dll ("));
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
-                foreach (UltraToolbar tb in toolbars.Toolbars)
-                    foreach (ToolBase t in tb.Tools)
-                        output.WriteLine(tb.Key + ": " + t.Key + " '" + t.SharedProps.Caption + "' " + t.GetType().Name);
-                foreach (Form f in window.MdiChildren) output.WriteLine("view " + f.Text + " " + f.GetType().Name);
+                string modules = null, energy = null, peak = null;
+                List<string> shown = ProgramWindow.Answering(form =>
+                {
+                    modules = Shown(form, "numNumberOfModules");
+                    energy = Shown(form, "numEnergyPerYear");
+                    peak = Shown(form, "numSumPeakPower");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent("500023ba-d15b-4f2d-a097-b9cb6f473520"));
+
+                Assert.Single(shown);
+                Assert.Equal("0", modules);
+                Assert.Equal("0.00", energy);
+                Assert.Equal("0.00", peak);
+                Assert.Empty(CyApp.ActiveDocument.FoilInternal.BaseObjectList.OfType<BaseSolarData>());
             });
         }
     }
