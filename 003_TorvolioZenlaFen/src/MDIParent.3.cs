@@ -85,7 +85,7 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref settingsMenuEntries);
           if (this.mainToolbar.Tools["Settings"] is PopupMenuTool ps)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.Settings)
+            if (menuEntry.SubCategory == SubMenuCategories.Settings || menuEntry.SubCategory == SubMenuCategories.ConfigPlugIn)
             {
               p_popupMenu       = ps;
               p_addFirstInGroup = settingsMenuEntries.Count == 1;
@@ -561,8 +561,8 @@ namespace Torvolio.ZenlaFen
           }
         }
       }
-      // If the group is missing, the tool is registered but placed nowhere on the ribbon.
-      if (p_tab.Groups.Exists(ribbonGroup))
+      // If the tab or the group is missing, the tool is registered but placed nowhere on the ribbon.
+      if (p_tab != null && p_tab.Groups.Exists(ribbonGroup))
       {
         p_tab.Groups[ribbonGroup].Tools.AddTool(p_tool.Key);
       }
