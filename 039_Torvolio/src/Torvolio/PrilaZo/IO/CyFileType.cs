@@ -40,5 +40,6 @@ namespace Torvolio.PrilaZo.IO {
         None,
         Unknown = 98,
         Custom = 99,
+        GenericData = 100,
     }
 }

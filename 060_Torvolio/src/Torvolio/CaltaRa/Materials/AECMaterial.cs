@@ -1028,6 +1028,11 @@ namespace Torvolio.CaltaRa.Materials
             }
         }
 
+        public void SetThermalConductivity(double value)
+        {
+            this.materialData.ThermalConductivity = value;
+        }
+
         public double SpecificThermalCapacity
         {
             get
