@@ -38,8 +38,8 @@ namespace Torvolio.PrilaZo.IO {
         SceneNode,
         MeshData,
         None,
+        GenericData,
         Unknown = 98,
         Custom = 99,
-        GenericData = 100,
     }
 }
