@@ -3,11 +3,10 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using Infragistics.Win.Misc;
-using Brivelin.CyAEC.Materials;
-using Brivelin.CyAEC.Collections;
-using Brivelin.CyAEC.Databases.AECMaterial;
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Elements;
+using Torvolio.CaltaRa.Materials;
+using Torvolio.CaltaRa.Collections;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
 using MelviZa.Ifc;
 using devDept.Eyeshot.Entities;
 using MelviZa.Core;
@@ -22,7 +21,7 @@ namespace MelviZa.Forms
 	{
 
 		
-		private AECMaterialSelectorExt составнойАдаптерВыбораМатериала;
+		private AECMaterialSelector составнойАдаптерВыбораМатериала;
 
 		
 		private AECMaterial material;
@@ -115,7 +114,7 @@ namespace MelviZa.Forms
 			material = AECMaterial.Default.Clone() as AECMaterial;
 			int index = materials.Add(material);
 			ComponentResourceManager componentResourceManager = new ComponentResourceManager(typeof(AecMaterialDialog));
-			составнойАдаптерВыбораМатериала = new AECMaterialSelectorExt();
+			составнойАдаптерВыбораМатериала = new AECMaterialSelector();
 			int x = groupBox1.Location.X + 4;
 			int y = groupBox1.Location.Y + 20;
 			составнойАдаптерВыбораМатериала.Location = new Point(x, y);

@@ -4,13 +4,13 @@ using System.Drawing;
 using System.Windows.Forms;
 using MelviZa;
 using MelviZa.Ifc;
-using MelviZa.Ifc.IfcModel;
-using MelviZa.Ifc.IfcSectional;
-using Brivelin.CyGUI;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyGUI.Sketches;
+using static MelviZa.Ifc.IfcModel;
+using static MelviZa.Ifc.IfcSectional;
+using Torvolio.CyGUI;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Sketches;
 
 
 namespace MelviZa.Forms {

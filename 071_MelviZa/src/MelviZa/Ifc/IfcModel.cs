@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using A;
 using MelviZa.Ifc.Helper;
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 using devDept.Eyeshot;
 using devDept.Eyeshot.Control;
 using devDept.Eyeshot.Entities;
@@ -285,6 +285,14 @@ namespace MelviZa.Ifc
         /// <summary>
         /// true-> Es wird nur der IFC-Schnitt(Bauteil oder Block) ausgewählt
         /// </summary>
+        /// <summary>
+        /// Meters per model unit, as CalcUnitFactor found it (0 before).
+        /// </summary>
+        public double UnitConversionFactor
+        {
+            get { return unitFactor; }
+        }
+
         public bool SelectOnlySectionElements
         {
             get { return selectOnlySectionElements; }

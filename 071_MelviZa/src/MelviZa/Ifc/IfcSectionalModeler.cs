@@ -3,13 +3,12 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 
-using Brivelin.CyCore;
-using Brivelin.CyGUI;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyGUI;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
 
-using MelviZa.C1Aec;
 using MelviZa.Ifc.Helper;
 
 using devDept.Eyeshot;
@@ -17,6 +16,7 @@ using devDept.Eyeshot.Control;
 using devDept.Eyeshot.Entities;
 using devDept.Eyeshot.Translators;
 using devDept.Geometry;
+using Plane = devDept.Geometry.Plane;
 
 
 
@@ -1060,8 +1060,8 @@ namespace MelviZa.Ifc
                         var plys = new List<Poly2>();
                         var lis = new List<Line2>();
 
-                        var tlo = new CFeaturePoly2(lines);
-                        if (tlo.CreatePolyList(plys, lis))
+                        var tlo = new MelviZa.Core.LineChainBuilder(lines);
+                        if (tlo.Process(plys, lis))
                         {
                             if (plys.Count > 0)
                             {

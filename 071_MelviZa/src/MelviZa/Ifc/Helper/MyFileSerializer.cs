@@ -1,9 +1,7 @@
 using System;
 using System.Text;
-using Brivelin.CyAEC.Databases.AECMaterial;
 using devDept.Serialization;
 using ProtoBuf.Meta;
-using Brivelin.CyAEC.Materials;
 using MelviZa.Core;
 
 
