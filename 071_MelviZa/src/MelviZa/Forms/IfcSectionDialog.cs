@@ -11,6 +11,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CyGUI.Sketches;
+using _VTX = A.Resources;
 
 
 namespace MelviZa.Forms {
@@ -177,7 +178,7 @@ namespace MelviZa.Forms {
 
         private void DrawLine(Line2 l) {
             SketchLine sl = new SketchLine(this.sdSketch, l);
-            sl.LineProps.PenStyle = Brivelin.CyGUI.Drawing.PenStyle.Point;
+            sl.LineProps.PenStyle = Torvolio.CyGUI.Drawing.PenStyle.Point;
             sl.LineProps.Width = 1f;
             sl.LineProps.LineColor = Color.LightGray;
             this.sdSketch.AddPrimitive(sl);
@@ -185,7 +186,7 @@ namespace MelviZa.Forms {
 
         private void DrawCorridorLine(Line2 l, Color c) {
             SketchLine sl = new SketchLine(this.sdSketch, l);
-            sl.LineProps.PenStyle = Brivelin.CyGUI.Drawing.PenStyle.Solid;
+            sl.LineProps.PenStyle = Torvolio.CyGUI.Drawing.PenStyle.Solid;
             sl.LineProps.Width = 1f;
             sl.LineProps.LineColor = c;
             this.sdSketch.AddPrimitive(sl);
@@ -222,7 +223,7 @@ namespace MelviZa.Forms {
             SketchPolygon poly = new SketchPolygon(this.sdSketch, p);
             poly.LineProps.Width = 2f;
             poly.LineProps.LineColor = Color.Blue;
-            poly.Filling.FillStyle = Brivelin.CyGUI.Drawing.FillStyle.Solid;
+            poly.Filling.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Solid;
             this.sdSketch.AddPrimitive(poly);
         }
 
@@ -238,7 +239,7 @@ namespace MelviZa.Forms {
         /// null, it returns before clearing, so the previous drawing stays visible.
         /// </summary>
         private void DrawResults() {
-            this.Res = this.mModeler.GetSectionResults(this.mData);
+            this.Res = this.mModeler.createSectionalLines(this.mData);
             if (this.Res == null) {
                 return;
             }
@@ -255,7 +256,7 @@ namespace MelviZa.Forms {
             foreach (PsiThermContour contour in this.Res.Contours) {
                 foreach (Poly2 p in contour.PolyList) {
                     SketchPolygon poly = new SketchPolygon(this.sdSketch, p);
-                    poly.Filling.FillStyle = Brivelin.CyGUI.Drawing.FillStyle.Transparent;
+                    poly.Filling.FillStyle = Torvolio.CyGUI.Drawing.FillStyle.Transparent;
                     // Alpha 100 of 255 keeps overlapping contours and the lines below them
                     // visible. Contours without a material fall back to orange.
                     poly.Filling.FillColor = contour.Material != null
@@ -367,27 +368,27 @@ namespace MelviZa.Forms {
             Infragistics.Win.Appearance appearance10 = new Infragistics.Win.Appearance();
             this.ultraGroupBox1 = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraLabel3 = new Infragistics.Win.Misc.UltraLabel();
-            this.inDiaEdit = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.inDiaEdit = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel5 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel4 = new Infragistics.Win.Misc.UltraLabel();
-            this.rightOuterEdit = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.leftOuterEdit = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.rightOuterEdit = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.leftOuterEdit = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel2 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel1 = new Infragistics.Win.Misc.UltraLabel();
-            this.TopEdit = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.HeightEdit = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.TopEdit = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.HeightEdit = new Torvolio.CyGUI.Controls.NumericEditor();
             this.ultraLabel8 = new Infragistics.Win.Misc.UltraLabel();
             this.btRePos = new Infragistics.Win.Misc.UltraButton();
             this.gbConnected = new Infragistics.Win.Misc.UltraGroupBox();
             this.ultraLabel7 = new Infragistics.Win.Misc.UltraLabel();
             this.ultraLabel6 = new Infragistics.Win.Misc.UltraLabel();
-            this.botConEdit = new Brivelin.CyGUI.Controls.NumericEditor();
-            this.topConEdit = new Brivelin.CyGUI.Controls.NumericEditor();
+            this.botConEdit = new Torvolio.CyGUI.Controls.NumericEditor();
+            this.topConEdit = new Torvolio.CyGUI.Controls.NumericEditor();
             this.btTurn180 = new Infragistics.Win.Misc.UltraButton();
             this.toolTip1 = new System.Windows.Forms.ToolTip(this.components);
             this.btTurnLeft = new Infragistics.Win.Misc.UltraButton();
             this.btTurnRight = new Infragistics.Win.Misc.UltraButton();
-            this.sdSketch = new Brivelin.CyGUI.Sketches.SketchDynamic();
+            this.sdSketch = new Torvolio.CyGUI.Sketches.SketchDynamic();
             this.btOK = new Infragistics.Win.Misc.UltraButton();
             this.btCancel = new Infragistics.Win.Misc.UltraButton();
             this.cbLayerWise = new System.Windows.Forms.CheckBox();
@@ -445,7 +446,7 @@ namespace MelviZa.Forms {
             this.inDiaEdit.Size = new System.Drawing.Size(93, 21);
             this.inDiaEdit.TabIndex = 22;
             this.inDiaEdit.Value = 1;
-            this.inDiaEdit.ValueType = Brivelin.CyGUI.Controls.NumericValueType.MilliMeter;
+            this.inDiaEdit.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MilliMeter;
             this.inDiaEdit.ValueChanging += new System.EventHandler(this.DataEdit_ValueChanged);
             // 
             // ultraLabel5
@@ -481,7 +482,7 @@ namespace MelviZa.Forms {
             this.rightOuterEdit.Size = new System.Drawing.Size(93, 21);
             this.rightOuterEdit.TabIndex = 19;
             this.rightOuterEdit.Value = 1;
-            this.rightOuterEdit.ValueType = Brivelin.CyGUI.Controls.NumericValueType.MilliMeter;
+            this.rightOuterEdit.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MilliMeter;
             this.rightOuterEdit.ValueChanged += new System.EventHandler(this.DataEdit_ValueChanged);
             // 
             // leftOuterEdit
@@ -495,7 +496,7 @@ namespace MelviZa.Forms {
             this.leftOuterEdit.Size = new System.Drawing.Size(93, 21);
             this.leftOuterEdit.TabIndex = 18;
             this.leftOuterEdit.Value = 1;
-            this.leftOuterEdit.ValueType = Brivelin.CyGUI.Controls.NumericValueType.MilliMeter;
+            this.leftOuterEdit.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MilliMeter;
             this.leftOuterEdit.ValueChanged += new System.EventHandler(this.DataEdit_ValueChanged);
             // 
             // ultraLabel2
@@ -531,7 +532,7 @@ namespace MelviZa.Forms {
             this.TopEdit.Size = new System.Drawing.Size(93, 21);
             this.TopEdit.TabIndex = 15;
             this.TopEdit.Value = 1;
-            this.TopEdit.ValueType = Brivelin.CyGUI.Controls.NumericValueType.MilliMeter;
+            this.TopEdit.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MilliMeter;
             this.TopEdit.ValueChanged += new System.EventHandler(this.DataEdit_ValueChanged);
             // 
             // HeightEdit
@@ -545,7 +546,7 @@ namespace MelviZa.Forms {
             this.HeightEdit.Size = new System.Drawing.Size(93, 21);
             this.HeightEdit.TabIndex = 14;
             this.HeightEdit.Value = 1;
-            this.HeightEdit.ValueType = Brivelin.CyGUI.Controls.NumericValueType.MilliMeter;
+            this.HeightEdit.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MilliMeter;
             this.HeightEdit.ValueChanged += new System.EventHandler(this.DataEdit_ValueChanged);
             // 
             // ultraLabel8
@@ -613,7 +614,7 @@ namespace MelviZa.Forms {
             this.botConEdit.Size = new System.Drawing.Size(93, 21);
             this.botConEdit.TabIndex = 19;
             this.botConEdit.Value = 1;
-            this.botConEdit.ValueType = Brivelin.CyGUI.Controls.NumericValueType.MilliMeter;
+            this.botConEdit.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MilliMeter;
             this.botConEdit.ValueChanged += new System.EventHandler(this.DataEdit_ValueChanged);
             // 
             // topConEdit
@@ -627,7 +628,7 @@ namespace MelviZa.Forms {
             this.topConEdit.Size = new System.Drawing.Size(93, 21);
             this.topConEdit.TabIndex = 18;
             this.topConEdit.Value = 1;
-            this.topConEdit.ValueType = Brivelin.CyGUI.Controls.NumericValueType.MilliMeter;
+            this.topConEdit.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MilliMeter;
             this.topConEdit.ValueChanged += new System.EventHandler(this.DataEdit_ValueChanged);
             // 
             // btTurn180

@@ -88,7 +88,8 @@ namespace Torvolio.CyGUI.Controls
 		Currency,
 		Energy,
 		/// <summary>Specific yield: energy per installed peak power (kWh/kWp).</summary>
-		KWhPerKWp
+		KWhPerKWp,
+		MilliMeter
 	}
 
 	internal enum ShellItemType

@@ -29,7 +29,8 @@ namespace Torvolio.CyGUI.Drawing
 		LinearGradient,
 		Symbol,
 		PathGradient,
-		CustomHatch
+		CustomHatch,
+		Transparent
 	}
 
 	public enum HAlignment
@@ -73,7 +74,8 @@ namespace Torvolio.CyGUI.Drawing
 		Dash,
 		Dot,
 		DashDot,
-		DashDotDot
+		DashDotDot,
+		Point
 	}
 
 	/// <summary>
