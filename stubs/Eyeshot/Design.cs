@@ -19,11 +19,11 @@ namespace devDept
         public Exception Error { get; protected set; }
 
         /// <summary>The work itself; none by default.</summary>
-        protected virtual void DoWork() { }
+        protected virtual void DoWorkCore() { }
 
         internal void Run()
         {
-            try { DoWork(); }
+            try { DoWorkCore(); }
             catch (Exception e) { Error = e; }
         }
     }
@@ -107,6 +107,13 @@ namespace devDept.Eyeshot.Control
         public EntityCollection Entities { get; private set; }
         public MaterialKeyedCollection Materials { get; private set; }
         public CurrentBlockInfo CurrentBlock { get; private set; }
+
+        /// <summary>Empties the model: entities and blocks.</summary>
+        public void Clear()
+        {
+            Entities.Clear();
+            Blocks.Clear();
+        }
         public Viewport ActiveViewport { get; private set; }
 
         /// <summary>Raised when a work unit started with StartWork has finished.</summary>

@@ -16,7 +16,7 @@ namespace Brivelin.PlugIns.PsiThermIFC.Tests
     {
         /// <summary>The import command on an IFC file the user chose before: the expired demo refuses it with the
         /// plug-in's licence message; behind that check, the import dialog the command makes opens with the section
-        /// modeler control on that file.</summary>
+        /// modeler control on that file, whose model stays empty and says why (the engine stand-in reads no IFC).</summary>
         [Fact]
         public void ImportCommandIsRefusedUnlicensedAndItsDialogHostsTheModelerOnTheFile()
         {
@@ -39,7 +39,8 @@ namespace Brivelin.PlugIns.PsiThermIFC.Tests
                     Assert.Null(plugIn.GetType().GetField("importDlg", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(plugIn));
 
                     // behind the check: the dialog as the command makes it on the remembered file
-                    string shownFile = null;
+                    string shownFile = null, status = null;
+                    int entities = -1;
                     using (var dlg = new ImportDialog(file))
                     {
                         DialogResult result = DialogResult.None;
@@ -49,12 +50,16 @@ namespace Brivelin.PlugIns.PsiThermIFC.Tests
                             if (ctrl == null)
                                 return null;
                             shownFile = ctrl.DefaultFilename;
+                            status = ctrl.Status;
+                            entities = ctrl.Model.Entities.Count;
                             return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.DialogResult == DialogResult.Cancel);
                         }, () => result = dlg.ShowDialog(window));
                         Assert.Equal(DialogResult.Cancel, result);
                         Assert.False(dlg.SaveModel(Path.ChangeExtension(file, ".copy.ifc")));
                     }
                     Assert.Equal(file, shownFile);
+                    Assert.Equal(0, entities);
+                    Assert.Contains(Path.GetFileName(file), status);
                 });
             }
             finally

@@ -1,18 +1,21 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Windows.Forms;
+
+using devDept.Eyeshot.Entities;
+using devDept.Eyeshot.Translators;
 
 using MelviZa.Ifc;
 
 namespace MelviZa.Controls
 {
     /// <summary>
-    /// The section modeler control that the thermal bridge IFC import hosts in its dialog: it holds the
-    /// IFC file the user works on (chosen here or handed in as the default file name) and hands a cut
-    /// section to its host through OnExportSectional ("create"; "back" once the host has taken it).
-    /// Written from its callers: the 3D model view and the section tools run on the Eyeshot engine
-    /// (IfcModel, IfcSectionalModeler), whose files are not built, so the view area stays empty and
-    /// no section can be cut; exporting is offered only for a section that was handed over.
+    /// The section modeler control that the thermal bridge IFC import hosts in its dialog: it reads the
+    /// IFC file the user works on (chosen here or handed in as the default file name) into its model view
+    /// (IfcModel) and hands the section cut by a section element of the model (IfcSectionalModeler) to its
+    /// host through OnExportSectional ("create"; "back" once the host has taken it).
+    /// Written from its callers.
     /// </summary>
     public class IfcSectionModelerCrtl : UserControl
     {
@@ -56,7 +59,9 @@ namespace MelviZa.Controls
         private TextBox tbFilename;
         private Button btnOpen;
         private Button btnExport;
-        private Panel viewport;
+        private Label lblStatus;
+        private IfcModel model;
+        private IfcSectionalModeler modeler;
 
         public IfcSectionModelerCrtl()
         {
@@ -67,8 +72,11 @@ namespace MelviZa.Controls
             top.Controls.Add(tbFilename);
             top.Controls.Add(btnOpen);
             top.Controls.Add(btnExport);
-            viewport = new Panel { Name = "viewport", Dock = DockStyle.Fill, BorderStyle = BorderStyle.Fixed3D };
-            Controls.Add(viewport);
+            lblStatus = new Label { Name = "lblStatus", Dock = DockStyle.Bottom, Height = 20 };
+            model = new IfcModel { Name = "model", Dock = DockStyle.Fill, BorderStyle = BorderStyle.Fixed3D };
+            modeler = new IfcSectionalModeler(model);
+            Controls.Add(model);
+            Controls.Add(lblStatus);
             Controls.Add(top);
             btnOpen.Click += btnOpen_Click;
             btnExport.Click += btnExport_Click;
@@ -85,7 +93,60 @@ namespace MelviZa.Controls
             {
                 defaultFilename = value ?? string.Empty;
                 tbFilename.Text = defaultFilename;
+                LoadModel();
             }
+        }
+
+        /// <summary>The model view.</summary>
+        public IfcModel Model
+        {
+            get { return model; }
+        }
+
+        /// <summary>What the last reading of the file gave: empty, or why it could not be read.</summary>
+        public string Status
+        {
+            get { return lblStatus.Text; }
+        }
+
+        /// <summary>
+        /// Reads the file into the model and prepares the modeler's solids and thermal materials; a file that
+        /// cannot be read leaves the model empty and says why in the status line.
+        /// </summary>
+        private void LoadModel()
+        {
+            model.Clear();
+            CurrentSection = null;
+            lblStatus.Text = string.Empty;
+            if (!File.Exists(defaultFilename))
+                return;
+            try
+            {
+                ReadIFC reader = new ReadIFC(defaultFilename);
+                reader.DoWork();
+                reader.AddTo(model);
+                model.CalcUnitFactor();
+                modeler.CreateMaterials();
+                modeler.createSectionalHelperList();
+                model.Invalidate();
+            }
+            catch (Exception exc)
+            {
+                model.Clear();
+                lblStatus.Text = exc.Message;
+            }
+        }
+
+        /// <summary>
+        /// Cuts the model with a section element of it and makes that the section to export (false: the model
+        /// has no section element, or the cut gave nothing).
+        /// </summary>
+        public bool SelectSection(Entity sectionElement)
+        {
+            IfcModel.SectionEntityHelper helper = model.FindSectionData(sectionElement);
+            IfcSectional.Results results = helper == null ? null : modeler.createSectionalLines(helper);
+            CurrentSection = results == null ? null : new IfcSectional { TheResults = results };
+            return CurrentSection != null;
         }
 
         /// <summary>The section that export hands to the host (null: nothing to export).</summary>
@@ -100,11 +161,14 @@ namespace MelviZa.Controls
         }
 
         /// <summary>
-        /// Saves the model under the given name; there is no model without the engine, so nothing is
-        /// written and false is returned.
+        /// Saves the model with its sections and thermal material table under the given name. False when no
+        /// model was read (nothing to save) or when it cannot be written: the Eyeshot stand-in has no file writer.
         /// </summary>
         public bool SaveModel(string filename)
         {
+            if (model.Entities.Count == 0)
+                return false;
+            modeler.SaveThermalMaterialTable();
             return false;
         }
 
