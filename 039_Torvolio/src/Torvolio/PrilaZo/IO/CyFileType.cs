@@ -38,6 +38,7 @@ namespace Torvolio.PrilaZo.IO {
         SceneNode,
         MeshData,
         None,
+        GenericData,
         Unknown = 98,
         Custom = 99,
     }
