@@ -34,6 +34,12 @@ namespace Torvolio.Tests
         /// five minutes fails.</summary>
         public static void Run(Action<MDIParent> job)
         {
+            Run(job, 5);
+        }
+
+        /// <summary>Runs a job that may take up to the given minutes.</summary>
+        public static void Run(Action<MDIParent> job, int minutes)
+        {
             MDIParent main = Window;
             Exception failure = null;
             IAsyncResult done = main.BeginInvoke((MethodInvoker)delegate
@@ -41,7 +47,7 @@ namespace Torvolio.Tests
                 try { job(main); }
                 catch (Exception e) { failure = e; }
             });
-            if (!done.AsyncWaitHandle.WaitOne(300000))
+            if (!done.AsyncWaitHandle.WaitOne(minutes * 60000))
                 throw new TimeoutException("the job did not end in the window");
             if (failure != null)
                 ExceptionDispatchInfo.Capture(failure).Throw();

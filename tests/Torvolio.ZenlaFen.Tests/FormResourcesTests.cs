@@ -62,7 +62,7 @@ namespace Torvolio.ZenlaFen.Tests
                         }
                     }
                 }
-            }));
+            }), 15);
             Assert.True(created > 300, created + " created");
             Assert.Empty(missing);
         }
