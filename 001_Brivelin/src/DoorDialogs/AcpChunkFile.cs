@@ -302,7 +302,7 @@ namespace DoorDialogs {
       header.reserve = br.ReadBytes(64);
       return true;
     }
-    public static PreviewInfo2 ReadPreviewInfo(BinaryReader br, string defaultName) {
+    public static ObjectPreviewInfo ReadPreviewInfo(BinaryReader br, string defaultName) {
       if (br == null || br.BaseStream == null || !br.BaseStream.CanRead)
         return null;
       string name = String.Empty;
@@ -363,7 +363,7 @@ namespace DoorDialogs {
       // An empty or missing name falls back to defaultName, which may itself be null.
       if (String.IsNullOrEmpty(name))
         name = defaultName;
-      return new PreviewInfo2(name,image1,image2);
+      return new ObjectPreviewInfo(name,image1,image2);
     }
     public static BinaryReader OpenRead(string fileName) {
       if (fileName == null || fileName.Length == 0)

@@ -24,7 +24,7 @@ namespace AcpImport.Elements
 {
 	#region DoorPlacement
 
-	internal class DoorPlacement : ImportableElement
+	internal class DoorPlacement : ITagPart
 	{
 		#region fields
 		private bool swapLR;
@@ -463,7 +463,7 @@ namespace AcpImport.Elements
 
 	#region WallSegmentFinish
 
-	internal class WallSegmentFinish : ImportableElement
+	internal class WallSegmentFinish : ITagPart
 	{
 		#region fields
 		private int lineStyleIndex = -1;
@@ -619,7 +619,7 @@ namespace AcpImport.Elements
 
 	#region TextureMapping
 
-	internal class TextureMapping : ImportableElement
+	internal class TextureMapping : ITagPart
 	{
 		#region fields
 		private int matIndex = -1;

@@ -10,7 +10,7 @@ namespace AcpImport.Elements
 	internal class ProjectRoot : ProjectNode
 	{
 		#region fileds
-		private PreviewInfo2 previewInfo;
+		private ObjectPreviewInfo previewInfo;
 		private readonly Vector3 origin;
 		private double scale;
 		private readonly Vector2 northPos;
@@ -45,7 +45,7 @@ namespace AcpImport.Elements
 		#endregion
 
 		#region properties
-		public PreviewInfo2 PreviewInfo
+		public ObjectPreviewInfo PreviewInfo
 		{
 			get { return previewInfo; }
 		}
@@ -77,7 +77,7 @@ namespace AcpImport.Elements
 				int count = 0;
 				foreach (ProjectNode child in this.Children)
 				{
-					StoryGroup data = child as StoryGroup;
+					BuildingNode data = child as BuildingNode;
 					if (data == null)
 						continue;
 					if (data.Chosen)
@@ -94,7 +94,7 @@ namespace AcpImport.Elements
 				int count = 0;
 				foreach (ProjectNode child in this.Children)
 				{
-					StoryGroup data = child as StoryGroup;
+					BuildingNode data = child as BuildingNode;
 					if (data == null)
 						continue;
 					if (data.Chosen)
@@ -155,7 +155,7 @@ namespace AcpImport.Elements
 					stmOinf.BaseStream.Position += childBytes;
 					stmOinf.BaseStream.Position = start + pointer + nameLen + childBytes;
 
-					StoryGroup storyData = new StoryGroup(this, name);
+					BuildingNode storyData = new BuildingNode(this, name);
 					this.Children.Add(storyData);
 
 					// Each story group's sub-chunks live at IDs spaced 16 apart, e.g. group 2
@@ -276,7 +276,7 @@ namespace AcpImport.Elements
 		#endregion
 
 		#region construction and destruction
-		public StoryEntry(StoryGroup parent, string name) : base(parent, name, true)
+		public StoryEntry(BuildingNode parent, string name) : base(parent, name, true)
 		{
 			wallCount = 0;
 		}

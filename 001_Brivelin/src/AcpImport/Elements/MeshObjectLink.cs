@@ -6,7 +6,7 @@ namespace AcpImport.Elements
 {
 	#region MeshObjectLink
 
-	internal class MeshObjectLink : ImportableNode
+	internal class MeshObjectLink : IObjectData
 	{
 		#region fields
 		private readonly ImportContext importData;
@@ -40,7 +40,7 @@ namespace AcpImport.Elements
 			if (meshID < 0)
 			{
 				meshID = data.MeshObjects.Count;
-				data.MeshObjects.Add(new MeshObject(meshFile));
+				data.MeshObjects.Add(new ObjectItem(meshFile));
 			}
 		}
 
@@ -63,7 +63,7 @@ namespace AcpImport.Elements
 		#endregion
 
 		#region properties
-		public MeshObject MeshObjectInfo
+		public ObjectItem MeshObjectInfo
 		{
 			get 
 			{

@@ -1,5 +1,4 @@
 using System;
-using Torvolio.CaltaRa.Elements.Components;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
 using Torvolio.CyVisu.Public;

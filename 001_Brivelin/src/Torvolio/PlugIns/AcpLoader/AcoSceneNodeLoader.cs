@@ -7,12 +7,10 @@ using Torvolio.CyMath;
 using Torvolio.CyGUI;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.IO;
-using Torvolio.CyGUI.PlugIn;
 using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Files;
 using Torvolio.CyVisu.Collections;
-using Torvolio.CyCore.Public;
-using static ArConChunkFiles.LightmapFormat;
+using static DoorDialogs.LightmapFormat;
 
 namespace Torvolio.PlugIns.AcpLoader
 {
