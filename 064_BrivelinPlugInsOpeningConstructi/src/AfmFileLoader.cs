@@ -3,15 +3,14 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
 
-using Brivelin.CyAEC.Elements.OpeningConstruction;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Configuration;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Data;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.Configuration;
+using Torvolio.PrilaZo.IO;
 
-using BrivelinLogging = Brivelin.PrilaZo.Logging;
+using BrivelinLogging = Torvolio.PrilaZo.Logging;
 
 namespace Brivelin.PlugIns.OpeningConstruction {
     /// <summary>

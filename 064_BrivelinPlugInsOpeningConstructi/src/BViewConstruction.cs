@@ -4,23 +4,19 @@ using System.Drawing;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 
-using Brivelin.CyAEC.Elements.OpeningConstruction;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.AutoTORVOLIO;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Snapping;
-using Brivelin.CyCore.ToolActions;
-using Brivelin.CyCore.Views;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Views;
 
-using Brivelin.CyGUI.Base;
+using Torvolio.CyGUI.Base;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
-using Brivelin.PlugIns.OpeningConstruction.CyCArea;
 using Brivelin.PlugIns.OpeningConstruction.Objects;
 
 namespace Brivelin.PlugIns.OpeningConstruction
@@ -696,7 +692,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
 		private void MnuEditConstruction(object sender, EventArgs e)
 		{
       ConstructionProperties dialog = new ConstructionProperties(this.construction);
-			if (dialog.ShowDialog(Brivelin.CyCore.Application.MDIWindow) == DialogResult.OK)
+			if (dialog.ShowDialog(Torvolio.CyCore.Application.MDIWindow) == DialogResult.OK)
 			{
 				// InitializeUpdate and FinalizeUpdate bracket the changes; FinalizeUpdate is
 				// skipped if anything in between throws.

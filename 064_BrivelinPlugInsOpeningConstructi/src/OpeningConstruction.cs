@@ -5,29 +5,29 @@ using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Controls.OpeningConstruction;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Controls.OpeningConstruction;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Licensing;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyCore.Views;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Licensing;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Views;
 
-using Brivelin.CyGUI;
+using Torvolio.CyGUI;
 
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
-using Brivelin.CyPlugIn;
+using Torvolio.CyPlugIn;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Win32;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Win32;
 
 using Brivelin.PlugIns.OpeningConstruction.Objects;
 using Brivelin.PlugIns.OpeningConstruction.Tools;
 
-using Application = Brivelin.CyCore.Application;
+using Application = Torvolio.CyCore.Application;
 
 namespace Brivelin.PlugIns.OpeningConstruction
 {

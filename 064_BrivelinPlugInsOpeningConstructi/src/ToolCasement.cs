@@ -1,10 +1,10 @@
 using System;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyMath;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
+using Torvolio.PrilaZo;
 using Brivelin.PlugIns.OpeningConstruction.Objects;
 using Brivelin.PlugIns.OpeningConstruction.Tools;
 

@@ -1,13 +1,10 @@
 using System;
 
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Derivatives;
-using Brivelin.CyCore.Events;
-using Brivelin.CyCore.Geometry2D;
+using Torvolio.CyCore;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Objects
 {

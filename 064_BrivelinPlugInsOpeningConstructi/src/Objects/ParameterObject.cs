@@ -6,26 +6,23 @@ using System.Drawing.Imaging;
 using System.Windows.Forms;
 using System.Runtime.Serialization;
 
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
-using Brivelin.CyAEC.Standards;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Base;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Drawing;
-using Brivelin.CyCore.Text;
-using Brivelin.CyCore.V2D;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Text;
+using Torvolio.CyCore.V2D;
 
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
 using Brivelin.PlugIns.OpeningConstruction;
 
@@ -54,7 +51,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		// constructors,destructors " interface "
 		///////////////////////////////////////
 
-		public ParameterObject(CyCore.Document document, Parameter parameter)
+		public ParameterObject(Torvolio.CyCore.Document document, Parameter parameter)
 			: base(document)
 		{
 			this.parameter = parameter;
@@ -64,7 +61,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			this.objectProps.Add(objectProp);
 		}
 
-		internal ParameterObject(CyCore.Document document, ParameterProperties objectProp)
+		internal ParameterObject(Torvolio.CyCore.Document document, ParameterProperties objectProp)
 			: base(document)
 		{
 			this.drawingPriority = BViewConstruction.frameDrawingPriority;

@@ -2,23 +2,21 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 
-using Brivelin.CyAEC.Elements.OpeningConstruction;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Base;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Drawing;
-using Brivelin.CyCore.Settings;
-using Brivelin.CyCore.V2D;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Settings;
+using Torvolio.CyCore.V2D;
 
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Controls;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Controls;
+using Torvolio.CyGUI.Drawing;
 
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Objects
 {
@@ -29,8 +27,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
         private System.Windows.Forms.Label lblParameterTypeValue;
         private System.Windows.Forms.Label lblParameterType;
         private System.Windows.Forms.Label lblParameterLength;
-        private CyGUI.Controls.NumericEditor numParameterDistance;
-        private CyGUI.Controls.NumericEditor numParameterLength;
+        private Torvolio.CyGUI.Controls.NumericEditor numParameterDistance;
+        private Torvolio.CyGUI.Controls.NumericEditor numParameterLength;
         private System.Windows.Forms.Label lblParameterDistance;
 		
 		/// <summary> 
@@ -140,8 +138,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			this.lblParameterTypeValue = new System.Windows.Forms.Label();
 			this.lblParameterType = new System.Windows.Forms.Label();
 			this.lblParameterLength = new System.Windows.Forms.Label();
-			this.numParameterDistance = new CyGUI.Controls.NumericEditor();
-			this.numParameterLength = new CyGUI.Controls.NumericEditor();
+			this.numParameterDistance = new Torvolio.CyGUI.Controls.NumericEditor();
+			this.numParameterLength = new Torvolio.CyGUI.Controls.NumericEditor();
 			this.lblParameterDistance = new System.Windows.Forms.Label();
 			((System.ComponentModel.ISupportInitialize)(this.numParameterDistance)).BeginInit();
 			((System.ComponentModel.ISupportInitialize)(this.numParameterLength)).BeginInit();
@@ -181,7 +179,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			this.numParameterDistance.MinValue = -10D;
 			this.numParameterDistance.Name = "numParameterDistance";
 			this.numParameterDistance.Value = 1D;
-			this.numParameterDistance.ValueType = CyGUI.Controls.NumericValueType.Length;
+			this.numParameterDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// numParameterLength
 			// 
@@ -191,7 +189,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			this.numParameterLength.MinValue = -10D;
 			this.numParameterLength.Name = "numParameterLength";
 			this.numParameterLength.Value = 1D;
-			this.numParameterLength.ValueType = CyGUI.Controls.NumericValueType.Length;
+			this.numParameterLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
 			// 
 			// lblParameterDistance
 			// 

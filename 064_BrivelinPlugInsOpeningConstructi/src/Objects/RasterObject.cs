@@ -6,26 +6,23 @@ using System.Drawing.Imaging;
 using System.Windows.Forms;
 using System.Runtime.Serialization;
 
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Elements;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
-using Brivelin.CyAEC.Standards;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Base;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Drawing;
-using Brivelin.CyCore.Text;
-using Brivelin.CyCore.V2D;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Text;
+using Torvolio.CyCore.V2D;
 
-using Brivelin.CyGUI;
-using Brivelin.CyGUI.Base;
-using Brivelin.CyGUI.Drawing;
+using Torvolio.CyGUI;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
 
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 
-using Brivelin.PrilaZo;
+using Torvolio.PrilaZo;
 
 using Brivelin.PlugIns.OpeningConstruction;
 
@@ -56,7 +53,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		// constructors,destructors " interface "
 		///////////////////////////////////////
 
-		public RasterObject(CyCore.Document document, Raster raster)
+		public RasterObject(Torvolio.CyCore.Document document, Raster raster)
 			: base(document)
 		{
 			this.drawingPriority = BViewConstruction.rasterDrawingPriority;

@@ -1,8 +1,8 @@
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.PrilaZo;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Collections;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
 using Brivelin.PlugIns.OpeningConstruction.Objects;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Tools;

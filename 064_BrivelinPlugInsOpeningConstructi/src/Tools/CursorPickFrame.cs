@@ -1,9 +1,9 @@
 using System.Drawing;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Tools;
 

@@ -1,9 +1,9 @@
 using System.Drawing;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Tools;
 

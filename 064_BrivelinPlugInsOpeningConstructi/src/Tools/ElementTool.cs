@@ -1,10 +1,10 @@
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyMath;
-using Brivelin.PrilaZo;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyMath;
+using Torvolio.PrilaZo;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 using Brivelin.PlugIns.OpeningConstruction.Objects;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Tools;
