@@ -14,7 +14,7 @@ namespace Torvolio.CyCore
 	[Serializable]
 	public class BGroup : BaseObject
 	{
-		private BaseObjectCollList baseObjectList;
+		protected BaseObjectCollList baseObjectList;
 		private readonly bool groupsMembers;
 
 		public BGroup(Document doc)

@@ -50,5 +50,7 @@ namespace Torvolio.CyCore
 		IsBeingCopied,
 		/// <summary>The object's editable state changed.</summary>
 		Editable,
+		ReadyForSave,
+		ReadyForSaveAs,
 	}
 }

@@ -5179,7 +5179,9 @@ namespace Torvolio.CyCore
 		public enum UndoMode
 			{
 			None,
-			CreateItem
+			CreateItem,
+			DoNothing,
+			IsSet
 			}
 		#endregion
 

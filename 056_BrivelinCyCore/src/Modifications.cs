@@ -39,6 +39,7 @@ namespace Torvolio.CyCore
 		MakeCalculatable = 1 << 26,
 		Recalculate = 1 << 27,
 		UpdateView = 1 << 28,
+		ResizeObjects = 1 << 29,
 		TranslateXY = MoveX | MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,

@@ -25,6 +25,8 @@ namespace Torvolio.CyCore
 		Update = 1 << 13,
 		Visualization = 1 << 14,
 		Elements = 1 << 15,
+		Unselect = 1 << 16,
+		Procs = 1 << 17,
 		All = ~None,
 		all = ~None,
 	}

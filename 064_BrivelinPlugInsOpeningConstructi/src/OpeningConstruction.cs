@@ -340,7 +340,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
       helpFilePath = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
       if (!String.IsNullOrEmpty(helpFilePath))
       {
-        PlugInMenuEntry plugInMenuProperties = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.Help_HelpTopics, ShowHelpFile);
+        PlugInMenuEntry plugInMenuProperties = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.Help_HelpTopics, (helpView, key) => ShowHelpFile(helpView));
         plugInHost.MenuAddEntry(plugInMenuProperties);
       }
 
@@ -485,7 +485,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
       IView construcView = CreateConstructionView(view.Document, construction);
       BViewConstruction currentViewFoil = GetConstructionViewFoil(construcView);
       if (currentViewFoil != null)
-        currentViewFoil.BuildConstruction();
+        currentViewFoil.CreateConstructionObjects();
       // This is called even if no foil was found. ResetConstructionView returns early for a null
       // view or a view that is not 2D.
       ResetConstructionView(construcView);
@@ -531,7 +531,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
               // Path is set before the construction is built, so a later plain save goes straight
               // back to this file.
               currentViewFoil.Path = openFileDialog.ChosenFile;
-              currentViewFoil.BuildConstruction();
+              currentViewFoil.CreateConstructionObjects();
             }
             ResetConstructionView(construcView);
           }

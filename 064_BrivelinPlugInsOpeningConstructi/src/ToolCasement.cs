@@ -11,12 +11,12 @@ using Brivelin.PlugIns.OpeningConstruction.Tools;
 namespace Brivelin.PlugIns.OpeningConstruction;
 
 /// <summary>
-/// Summary description for ToolCasement.
+/// Summary description for CasementTool.
 /// </summary>
-internal class ToolCasement : ToolRectangle {
+internal class CasementTool : ToolRectangle {
   readonly CasementProperties _casementProperties;
 
-  public ToolCasement (Document doc, BViewConstruction viewFoil, int subType)
+  public CasementTool (Document doc, BViewConstruction viewFoil, int subType)
     : base (doc, viewFoil, ResourceHelper.GetString ("strCasementObject"), null,
             ExclusiveMode.ActiveToolExclusive, 2, RectType.Horizontal) {
     if (viewFoil == null)

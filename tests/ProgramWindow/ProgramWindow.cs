@@ -68,6 +68,17 @@ namespace Torvolio.Tests
                         ui.SetApartmentState(ApartmentState.STA);
                         ui.IsBackground = true;
                         ui.Start();
+                        // When the runner unloads the test domain, the window's message loop ends as the program's
+                        // does, so its thread ends: Mono's unload does not wait out a thread in its message loop.
+                        AppDomain.CurrentDomain.DomainUnload += (sender, args) =>
+                        {
+                            MDIParent main = window;
+                            if (main == null || !main.IsHandleCreated)
+                                return;
+                            try { main.BeginInvoke((MethodInvoker)System.Windows.Forms.Application.ExitThread); }
+                            catch (Exception) { return; }
+                            ui.Join(10000);
+                        };
                         if (!ready.WaitOne(300000))
                             startFailure = new TimeoutException("the main window did not come up");
                     }

@@ -120,6 +120,8 @@ namespace Torvolio.CyCore.Cursors
             RubberLine = 2,
             RubberArrow = 3,
             Rectangle = 4,
+            Custom = 5,
+            Default = 6,
         }
     }
 }

@@ -32,5 +32,6 @@ namespace Torvolio.CyCore.PlugIn
 		Help,
 		HelpPlugIn,
 		HelpOther,
+		Help_HelpTopics,
 	}
 }

@@ -33,7 +33,8 @@ namespace Torvolio.CyCore.Tools
 			Point,
 			Object,
 			Abort,
-			Exit
+			Exit,
+			DoneAccepted
 		};
 
 		[Flags()]
@@ -48,7 +49,8 @@ namespace Torvolio.CyCore.Tools
 		public enum ExclusiveMode
 		{
 			Exclusive,
-			Nestable
+			Nestable,
+			ActiveToolExclusive
 		}
 
 		/// <summary>

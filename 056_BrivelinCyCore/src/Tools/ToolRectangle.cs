@@ -21,7 +21,8 @@ namespace Torvolio.CyCore.Tools
 			Rectangle2Point,
 			Rotated,
 			rtCenterSize,
-			tConvex
+			tConvex,
+			Horizontal
 		}
 
 		protected Vector3List points;

@@ -113,7 +113,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			if (theParameter == null) 
 				return;
 
-			Unit lengthUnit = CyCore.Application.Settings.Unit.Units[UnitKind.Length];
+			Unit lengthUnit = Torvolio.CyCore.Application.DefaultLengthUnit;
 			if (lengthUnit != null)
 				textDimension.Text = lengthUnit.FormatValue(theParameter.Length, false);
 			else
@@ -123,7 +123,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			double height = 0;
 			// Measures the label in world units for the first view; height and width size both the
 			// background box and the text below.
-			textDimension.UpdateWorldDimensions(viewMan.ViewPairCollection[0].View, ref height, ref width);
+			textDimension.UpdateWorldDimensions(viewMan[0].View, ref height, ref width);
 
 	
 			Line2 baseLine = theParameter.CreateBaseLine();
@@ -279,7 +279,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 
 		static TextProperties CreateTextDimension()
 		{
-			TextProperties textProp = new TextProperties(typeof(ParameterObject), TextKind.Word);
+			TextProperties textProp = new TextProperties(typeof(ParameterObject), TextType.TwoD);
 			textProp.TextData.FamilyName = FontFamily.GenericSansSerif.Name;
 			textProp.TextData.HAlign = HAlignment.Center;
 			textProp.TextData.VAlign = VAlignment.Center;

@@ -53,7 +53,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			}
 			else
 			{
-				this.DesignInitialize();
+				this.InitializeComponent();
 			}
 		}
 		
@@ -73,7 +73,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		{
 			base.PostInitialize();
 			// Builds the controls deferred by the pre-initializing constructor.
-			this.DesignInitialize();
+			this.InitializeComponent();
 		}
 		
 		protected override void OnInitDialogPage(object sender, CyInitDialogEventArgs e)

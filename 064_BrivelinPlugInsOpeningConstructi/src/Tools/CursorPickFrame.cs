@@ -39,7 +39,7 @@ public class CursorPickFrame : CursorStandard {
     if (viewMap.ViewFoil is not BViewConstruction viewConstruction)
       return;
 
-    using Cursor.CursorGraphics cg = new (graphics, lineWidth, lineColor);
+    using Cursor.GdiXorDrawing cg = new (graphics, lineWidth, lineColor);
     if (viewMap is not ViewMap2D viewMap2d)
       return;
     ViewMan2D viewMan = viewMap2d.ViewMan2D;

@@ -29,7 +29,7 @@ public class CursorPlaceParameter : CursorStandard {
     // coordinates.
     if (!ReferenceEquals (viewMap, tool.StartViewMap))
       return;
-    using Cursor.CursorGraphics cg = new (graphics, lineWidth, lineColor);
+    using Cursor.GdiXorDrawing cg = new (graphics, lineWidth, lineColor);
     if (viewMap is not ViewMap2D viewMap2D)
       return;
     ViewMan2D viewMan = viewMap2D.ViewMan2D;

@@ -20,6 +20,8 @@ namespace Torvolio.PrilaZo
         /// <summary>An exception caught and handled.</summary>
         ExceptionCaught,
         /// <summary>An exception created to be thrown.</summary>
-        ExceptionThrown
+        ExceptionThrown,
+        /// <summary>An exception logged as it is (the opening construction plug-in's logs).</summary>
+        Exception
     }
 }

@@ -39,6 +39,14 @@ namespace Torvolio.PrilaZo.Win32
 			public static string LK = null;
 		}
 
+		/// <summary>Opens the library's access for an application with the length of its trial in days (the
+		/// opening construction plug-in's licence queries): without the library it answers as StartUp does, which
+		/// finds no key.</summary>
+		public static int InitializeAccess(string appID, int trialDays)
+		{
+			return StartUp(appID);
+		}
+
 		/// <summary>The user info of the key behind the handle: none without the library.</summary>
 		internal static SL_INFO GetUserInfo(int handle)
 		{

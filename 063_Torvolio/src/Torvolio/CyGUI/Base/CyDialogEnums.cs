@@ -108,7 +108,9 @@ namespace Torvolio.CyGUI.Base
 		EditReference,
 		AllUpperCase,
 		AllSmallerCase,
-		FirstUpperCase
+		FirstUpperCase,
+		Default,
+		Lower
 	}
 
 	/// <summary>
@@ -122,6 +124,9 @@ namespace Torvolio.CyGUI.Base
 		DataValidated,
 		DataInvalid,
 		DialogUpdated,
-		DialogIndeterminate
+		DialogIndeterminate,
+		OK,
+		Failed,
+		DataUpdated
 	}
 }

@@ -64,7 +64,8 @@ namespace Torvolio.CyGUI.Drawing
 		/// <summary>
 		/// Drawn with the pen scaled over the object's extent, like a back line.
 		/// </summary>
-		UseBackLine
+		UseBackLine,
+		Dash
 	}
 
 	public enum PenStyle
@@ -73,7 +74,8 @@ namespace Torvolio.CyGUI.Drawing
 		Dash,
 		Dot,
 		DashDot,
-		DashDotDot
+		DashDotDot,
+		Centered
 	}
 
 	/// <summary>

@@ -26,6 +26,11 @@ namespace Torvolio.CyGUI.Drawing
 	public class FillProperties: CyDialogData, ICyDialogPageProvider, ICyDialogPageCustomizer, ICyDialogDefaultsProvider
 	{
 		/// <summary>
+		/// A shared default fill (as LineProperties.Default).
+		/// </summary>
+		public static readonly FillProperties Default = new FillProperties();
+
+		/// <summary>
 		/// Initialisiert eine <see cref="FillProperties"/>-Klasse.
 		/// </summary>
 		public FillProperties ()

@@ -19,6 +19,13 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
         Fold,
         LiftSlideTilt,
         Swing,
-        SlideTilt
+        SlideTilt,
+        Tilt,
+        TiltTurn,
+        Tilted,
+        Roll,
+        SlideStacked,
+        SlideLift,
+        Pendulum
     }
 }

@@ -1,0 +1,136 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Brivelin.PlugIns.OpeningConstruction.Tests
+{
+    /// <summary>
+    /// The opening construction plug-in in the program's window. The host creates it from its plug-in folder and its
+    /// Initialize refuses this application (the plug-in asks for another application guid), so its tools are not on
+    /// the window; its jobs are run from the plug-in object the host created, as its tool handlers run them.
+    /// </summary>
+    public class OpeningConstructionTests
+    {
+        const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.Instance;
+
+        static PlugInData PlugIn
+        {
+            get { return CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == "Brivelin.PlugIns.OpeningConstruction.OpeningConstruction"); }
+        }
+
+        static object Call(Type type, object target, string method, params object[] args)
+        {
+            return type.GetMethod(method, Any).Invoke(target, args);
+        }
+
+        /// <summary>File/New: the plan view of the new document.</summary>
+        static View2D NewPlan(MDIParent window)
+        {
+            var before = window.MdiChildren.ToList();
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            System.Windows.Forms.Application.DoEvents();
+            return window.MdiChildren.Except(before).OfType<View2D>().Single();
+        }
+
+        static string[] ObjectsOf(BFoil foil)
+        {
+            return foil.BaseObjectList.Cast<object>().Select(o => o.GetType().Name).ToArray();
+        }
+
+        [Fact]
+        public void TheHostCreatesThePlugInWhoseHostCheckRefusesThisApplication()
+        {
+            ProgramWindow.Run(window =>
+            {
+                PlugInData data = PlugIn;
+                Assert.False(data.Initialized);
+                Assert.Contains(CyApp.PlugInHost.LoadErrors, e => e.Contains("(Brivelin.PlugIns.OpeningConstruction.OpeningConstruction)")
+                    && e.EndsWith(new InvalidHostAppException().Message));
+            });
+        }
+
+        /// <summary>New window: a construction view opens beside the plan with the default construction, a raster of
+        /// three by three fields of 1 m, its raster and its frame placed in it.</summary>
+        [Fact]
+        public void TheNewWindowToolOpensAConstructionViewWithItsRasterAndFrame()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D plan = NewPlan(window);
+                Document doc = plan.Document;
+                Type plugIn = PlugIn.PlugIn.GetType();
+                Guid toolNew = (Guid)Call(plugIn.Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper"), null, "GetGuid", "ToolNew");
+                int views = doc.Views.Count;
+
+                Call(plugIn, null, "ConstructionTool_Click", plan, toolNew);
+
+                Assert.Equal(views + 1, doc.Views.Count);
+                BFoil foil = (BFoil)doc.Views[doc.Views.Count - 1].ViewMap.ViewFoil;
+                Assert.Equal("BViewConstruction", foil.GetType().Name);
+                Construction construction = (Construction)foil.GetType().GetProperty("Construction").GetValue(foil);
+                Assert.Equal(3.0, construction.Raster.Width, 6);
+                Assert.Equal(3.0, construction.Raster.Height, 6);
+                string[] objects = ObjectsOf(foil);
+                Assert.Equal(1, objects.Count(n => n == "RasterObject"));
+                Assert.Equal(1, objects.Count(n => n == "FrameObject"));
+                Assert.DoesNotContain("CasementObject", objects);
+            });
+        }
+
+        /// <summary>Open: a construction file (.afm) of 120 by 120 cm (its width and height dimensions) with two raster
+        /// fields of 60 cm and a turn-tilt casement over the left field is read by the plug-in's loader and placed as the open tool places it after its file
+        /// dialog: a construction view with the raster, the frame and the casement.</summary>
+        [Fact]
+        public void AnOpenedConstructionFilePlacesItsCasement()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".afm");
+            File.WriteAllLines(file, new[]
+            {
+                "[Allgemeines]", "Name=Window 60", "Tuer=false",
+                "[Achsen]", "X1=60", "X2=60", "Y1=120",
+                "[Masz1]", "Name=Breite", "Laenge=120,40", "Knoten1=0,0", "Knoten2=2,0",
+                "[Masz2]", "Name=Hoehe", "Laenge=120,40", "Knoten1=0,0", "Knoten2=0,1",
+                "[Rahmen]", "Rahmendicke=6", "RahmenDefaults=7,0,0,0,0,0",
+                "[Fluegel1]", "Name=Left", "Typ=1,1", "Knoten1=0,0", "Knoten2=1,1", "Gangart=DK",
+            });
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    View2D plan = NewPlan(window);
+                    Document doc = plan.Document;
+                    Type plugIn = PlugIn.PlugIn.GetType();
+                    object loader = Activator.CreateInstance(plugIn.Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.AfmFileLoader"));
+                    Construction construction = (Construction)Call(loader.GetType(), loader, "Load", file);
+                    Assert.Equal("Window 60", construction.Name);
+
+                    IView view = (IView)Call(plugIn, null, "CreateConstructionView", doc, construction);
+                    object foil = Call(plugIn, null, "GetConstructionViewFoil", view);
+                    Call(foil.GetType(), foil, "CreateConstructionObjects");
+
+                    object casementObject = ((BFoil)foil).BaseObjectList.Cast<object>().Single(o => o.GetType().Name == "CasementObject");
+                    Casement casement = (Casement)casementObject.GetType().GetProperty("Casement").GetValue(casementObject);
+                    Assert.IsType<CasementRectangle>(casement);
+                    Assert.Equal("Left", casement.Name);
+                    Assert.Equal(CasementType.TurnTilt, casement.Type);
+                    Assert.Equal(1, casement.NodeRightTop.NodeX);
+                    Assert.Equal(1, casement.NodeRightTop.NodeY);
+                    Assert.Equal(1.2, construction.Raster.Width, 6);
+                    Assert.Equal(1, ObjectsOf((BFoil)foil).Count(n => n == "FrameObject"));
+                });
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+    }
+}
