@@ -5209,7 +5209,9 @@ namespace Torvolio.CyCore
 		public enum UndoMode
 			{
 			None,
-			CreateItem
+			CreateItem,
+			DoNothing,
+			IsSet
 			}
 		#endregion
 

@@ -58,6 +58,8 @@ namespace Torvolio.CyCore
 		// the modifications that act across several objects at once (distributing them, a stretch that carries on
 		// to the neighbours), and those that change an object's outline
 		SharableModifications = DistributeX | DistributeY | StretchPropagate,
+		// the modifications that change an object's size
+		ResizeObjects = Resize | Scale | Stretch,
 		Contour = MoveVertex | Stretch | StretchPropagate,
 		TransformMask = Move | Rotate | RotateInViewPlane | Mirror | MirrowX | MirrowY | Transform | Scale,
 		All = ~None,

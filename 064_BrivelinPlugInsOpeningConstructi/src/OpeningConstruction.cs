@@ -5,29 +5,29 @@ using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 
-using Brivelin.CyAEC;
-using Brivelin.CyAEC.Controls.OpeningConstruction;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Controls.OpeningConstruction;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
-using Brivelin.CyCore;
-using Brivelin.CyCore.Licensing;
-using Brivelin.CyCore.PlugIn;
-using Brivelin.CyCore.Views;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Licensing;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyCore.Views;
 
-using Brivelin.CyGUI;
+using Torvolio.CyGUI;
 
-using Brivelin.CyMath;
+using Torvolio.CyMath;
 
-using Brivelin.CyPlugIn;
+using Torvolio.CyPlugIn;
 
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.IO;
-using Brivelin.PrilaZo.Win32;
+using Torvolio.PrilaZo;
+using Torvolio.PrilaZo.IO;
+using Torvolio.PrilaZo.Win32;
 
 using Brivelin.PlugIns.OpeningConstruction.Objects;
 using Brivelin.PlugIns.OpeningConstruction.Tools;
 
-using Application = Brivelin.CyCore.Application;
+using Application = Torvolio.CyCore.Application;
 
 namespace Brivelin.PlugIns.OpeningConstruction
 {
@@ -340,7 +340,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
       helpFilePath = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
       if (!String.IsNullOrEmpty(helpFilePath))
       {
-        PlugInMenuEntry plugInMenuProperties = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.Help_HelpTopics, ShowHelpFile);
+        PlugInMenuEntry plugInMenuProperties = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.Help_HelpTopics, (helpView, key) => ShowHelpFile(helpView));
         plugInHost.MenuAddEntry(plugInMenuProperties);
       }
 
@@ -485,7 +485,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
       IView construcView = CreateConstructionView(view.Document, construction);
       BViewConstruction currentViewFoil = GetConstructionViewFoil(construcView);
       if (currentViewFoil != null)
-        currentViewFoil.BuildConstruction();
+        currentViewFoil.CreateConstructionObjects();
       // This is called even if no foil was found. ResetConstructionView returns early for a null
       // view or a view that is not 2D.
       ResetConstructionView(construcView);
@@ -531,7 +531,7 @@ namespace Brivelin.PlugIns.OpeningConstruction
               // Path is set before the construction is built, so a later plain save goes straight
               // back to this file.
               currentViewFoil.Path = openFileDialog.ChosenFile;
-              currentViewFoil.BuildConstruction();
+              currentViewFoil.CreateConstructionObjects();
             }
             ResetConstructionView(construcView);
           }

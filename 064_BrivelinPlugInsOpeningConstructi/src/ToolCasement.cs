@@ -1,22 +1,22 @@
 using System;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Collections;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyMath;
-using Brivelin.CyAEC.Elements.OpeningConstruction;
-using Brivelin.PrilaZo;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
+using Torvolio.CaltaRa.Elements.OpeningConstruction;
+using Torvolio.PrilaZo;
 using Brivelin.PlugIns.OpeningConstruction.Objects;
 using Brivelin.PlugIns.OpeningConstruction.Tools;
 
 namespace Brivelin.PlugIns.OpeningConstruction;
 
 /// <summary>
-/// Summary description for ToolCasement.
+/// Summary description for CasementTool.
 /// </summary>
-internal class ToolCasement : ToolRectangle {
+internal class CasementTool : ToolRectangle {
   readonly CasementProperties _casementProperties;
 
-  public ToolCasement (Document doc, BViewConstruction viewFoil, int subType)
+  public CasementTool (Document doc, BViewConstruction viewFoil, int subType)
     : base (doc, viewFoil, ResourceHelper.GetString ("strCasementObject"), null,
             ExclusiveMode.ActiveToolExclusive, 2, RectType.Horizontal) {
     if (viewFoil == null)

@@ -33,5 +33,6 @@ namespace Torvolio.CyCore.PlugIn
 		Help,
 		HelpPlugIn,
 		HelpOther,
+		Help_HelpTopics,
 	}
 }

@@ -1,9 +1,9 @@
 using System.Drawing;
-using Brivelin.CyCore;
-using Brivelin.CyCore.Tools;
-using Brivelin.CyCore.Cursors;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
+using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyCore.Cursors;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Tools;
 
@@ -29,7 +29,7 @@ public class CursorPlaceParameter : CursorStandard {
     // coordinates.
     if (!ReferenceEquals (viewMap, tool.StartViewMap))
       return;
-    using Cursor.CursorGraphics cg = new (graphics, lineWidth, lineColor);
+    using Cursor.GdiXorDrawing cg = new (graphics, lineWidth, lineColor);
     if (viewMap is not ViewMap2D viewMap2D)
       return;
     ViewMan2D viewMan = viewMap2D.ViewMan2D;

@@ -65,7 +65,8 @@ namespace Torvolio.CyGUI.Drawing
 		/// <summary>
 		/// Drawn with the pen scaled over the object's extent, like a back line.
 		/// </summary>
-		UseBackLine
+		UseBackLine,
+		Dash
 	}
 
 	public enum PenStyle
@@ -75,7 +76,8 @@ namespace Torvolio.CyGUI.Drawing
 		Dot,
 		DashDot,
 		DashDotDot,
-		Point
+		Point,
+		Centered
 	}
 
 	/// <summary>
