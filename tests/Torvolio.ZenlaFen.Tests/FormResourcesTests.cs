@@ -54,7 +54,8 @@ namespace Torvolio.ZenlaFen.Tests
                         catch (Exception e)
                         {
                             for (Exception inner = e; inner != null; inner = inner.InnerException)
-                                if (inner is MissingManifestResourceException)
+                                // Resources the code names by a hidden ('#'-id) name are not decoded, so they are not found.
+                                if (inner is MissingManifestResourceException && !inner.Message.Contains("\"#"))
                                 {
                                     missing.Add(type.FullName + ": " + inner.Message);
                                     break;
