@@ -31,8 +31,9 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         }
 
         /// <summary>On a new document's hipped roof over a 10 m x 8 m plan (drawn with the roof plug-in's rectangle
-        /// tool), the "On roof" tool places solar modules on the roof surface the user clicks (the default module
-        /// of the module articles); the evaluation tool then shows the yield the code computes for them.</summary>
+        /// tool), the "On roof" tool places nothing beside the roof and fills the roof surface the user clicks with
+        /// solar modules (the default module of the module articles, 300 Wp); the evaluation tool then shows their
+        /// number, their peak power and the energy a year the code computes for them.</summary>
         [Fact]
         public void OnRoofToolPlacesModulesOnTheRoofAndTheirYieldIsShown()
         {
@@ -48,20 +49,25 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
 
                 Handler("Torvolio.PlugIns.SolarPlants.SolarPlants", "SolarPlantRoof_ToolClick")
                     .Invoke(null, new object[] { CyApp.ActiveView, new Guid("{4D4E054D-7C30-5D4A-AD9A-2B0DD9EE38E3}") });
+                // a click beside the roof places nothing, and the tool goes on
+                Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(20, 20));
+                Assert.Empty(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
                 Assert.Equal(Tool.Result.Done, ProgramWindow.Point(5, 1.5));
 
                 BaseSolarPlant plant = Assert.Single(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
                 int count = plant.PlantProps.GetNumberOfModules();
                 Assert.True(count > 0);
-                string modules = null, peak = null;
+                string modules = null, peak = null, energy = null;
                 ProgramWindow.Answering(form =>
                 {
                     modules = Shown(form, "numNumberOfModules");
                     peak = Shown(form, "numSumPeakPower");
+                    energy = Shown(form, "numEnergyPerYear");
                     return ProgramWindow.Confirm(form);
                 }, () => window.InvokeToolClickEvent("500023ba-d15b-4f2d-a097-b9cb6f473520"));
                 Assert.Equal(count.ToString(), modules);
                 Assert.Equal((count * 300.0).ToString("0.00"), peak);
+                Assert.True(double.Parse(energy) > 0);
             });
         }
 
