@@ -248,8 +248,21 @@ namespace Torvolio.CyCore
 			get { return this.solidFacePolys; }
 		}
 
+		/// <summary>
+		/// Whether the element's scene node is made.
+		/// </summary>
+		internal bool HasVisualizationObject
+		{
+			get { return this.visualizationObject != null; }
+		}
+
+		/// <summary>
+		/// The element's scene node, made from its solids on the first call (the derived elements fill it then).
+		/// </summary>
 		public override ISceneNode GetVisualizationObject()
 		{
+			if (this.visualizationObject == null)
+				this.CreateVisualizationObject();
 			return this.visualizationObject;
 		}
 

@@ -225,6 +225,10 @@ namespace Torvolio.CyCore
 			foreach (IBaseObject member in objects ?? this.BaseObjectList)
 			{
 				BaseObject baseObject = member as BaseObject;
+				// An element whose scene node is not made yet has no bounds to mark (its node is made when first asked for).
+				BConstructionalElement element = member as BConstructionalElement;
+				if (element != null && !element.HasVisualizationObject)
+					continue;
 				ISceneNode node = baseObject != null ? baseObject.GetVisualizationObject() : null;
 				if (node != null)
 				{

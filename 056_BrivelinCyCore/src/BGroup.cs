@@ -89,6 +89,27 @@ namespace Torvolio.CyCore
 			}
 		}
 
+		/// <summary>
+		/// The group's document; a group given its document (as the loader does for a foil read from a file)
+		/// hands it on to its members, as on deserialization.
+		/// </summary>
+		public override Document Document
+		{
+			get { return base.Document; }
+			set
+			{
+				base.Document = value;
+				foreach (IBaseObject member in this.baseObjectList)
+				{
+					BaseObject baseObject = member as BaseObject;
+					if (baseObject != null && baseObject.Document != value)
+					{
+						baseObject.Document = value;
+					}
+				}
+			}
+		}
+
 		public override void OnDeserialization(object sender)
 		{
 			base.OnDeserialization(sender);

@@ -101,6 +101,8 @@ namespace Torvolio.PrilaZo.Serialization
 		{
 			#region ** ( fix up old type names and assemblies in case of surface is allowed to be loaded )
 
+			// Parts that kept the earlier name (e.g. Brivelin.PlugIns.PsiTherm) are bound by their own name below.
+			string keptTypeName = typeName;
 			typeName = typeName.Replace("Brivelin", "Torvolio");
 
 			if (typeName.StartsWith("0."))
@@ -239,6 +241,9 @@ namespace Torvolio.PrilaZo.Serialization
 			#endregion
 
 			Type rightTypeDefinition = System.Type.GetType(string.Format("{0}, {1}", typeName, assemblyName));
+
+			if (rightTypeDefinition == null && keptTypeName != typeName)
+				rightTypeDefinition = System.Type.GetType(string.Format("{0}, {1}", keptTypeName, assemblyName));
 
 			if (rightTypeDefinition == null)
 			{
