@@ -1198,14 +1198,11 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// Takes the object out of its document (with an undo entry when asked).
+		/// Detaches the deleted object from the objects it refers to; its callers take it out of its foil
+		/// themselves (Document.Remove), or dispose it with its document.
 		/// </summary>
 		public virtual void Delete(bool createUndoEntry)
 		{
-			if (this.objectDocument != null && (this.objectFoil != null || this is BFoil))
-			{
-				this.objectDocument.Remove(this, createUndoEntry ? Document.UndoMode.CreateItem : Document.UndoMode.None);
-			}
 			this.DetachReferences();
 		}
 

@@ -137,6 +137,27 @@ namespace Torvolio.ZenlaFen
 			set { viewMapHook = value; }
 		}
 
+		/// <summary>
+		/// The main window's children pass their closing to the application, which may keep the view open
+		/// (a view with objects, the save question of the document's last view).
+		/// </summary>
+		protected override void OnClosing(System.ComponentModel.CancelEventArgs e)
+		{
+			base.OnClosing(e);
+			if (!e.Cancel)
+				Torvolio.CyCore.Application.OnMdiChildClosing(this, e);
+		}
+
+		/// <summary>
+		/// A closed view leaves its document; the document's last view closes the document.
+		/// </summary>
+		protected override void OnClosed(EventArgs e)
+		{
+			base.OnClosed(e);
+			if (document != null)
+				Torvolio.CyCore.Application.OnMdiChildClosed(this);
+		}
+
 		protected override void Dispose(bool disposing)
 		{
 			if (disposing)

@@ -362,7 +362,10 @@ namespace Torvolio.CyCore.Collections
 		/// </summary>
 		public DialogResult ShowDialog(IWin32Window owner)
 		{
-			using (CyPageDialog dialog = new CyPageDialog())
+			// A plain page dialog has no page container: the list or tree dialog that the first properties prefer
+			// shows the pages, as for a dialog object.
+			using (CyPageDialog dialog = this.count > 0 && this.items[0] != null && this.items[0].PreferedPageDialog == PageDialogType.TreeDialog
+				? (CyPageDialog)new CyTreeDialog() : new CyListDialog())
 			{
 				return dialog.ShowDialog(owner, (IList)this);
 			}

@@ -208,6 +208,13 @@ namespace Torvolio.CyGUI.Base
 			// Handlers run before the check, so a FinishingDialog handler can set
 			// finishDialogArgs.Cancel to keep the dialog open. When finishDialogArgs is null,
 			// closing is never vetoed here.
+			// Mono closes a modal dialog as soon as its OK or Cancel button sets the dialog's result, before
+			// the button's Click runs: the result is recorded here first, as the buttons record it.
+			if (Modal && finishDialogArgs != null && (DialogResult == DialogResult.OK || DialogResult == DialogResult.Cancel))
+			{
+				finishDialogArgs.Cancel = false;
+				finishDialogArgs.Result = DialogResult;
+			}
 			OnFinishingDialog();
 			//
 			if (finishDialogArgs != null)

@@ -187,7 +187,17 @@ namespace Torvolio.CyGUI.Controls
         /// </summary>
         public override object Clone()
         {
-            CatalogListViewItem item = (CatalogListViewItem)base.Clone();
+            ListViewItem copy = (ListViewItem)base.Clone();
+            CatalogListViewItem item = copy as CatalogListViewItem;
+            // Mono's ListViewItem.Clone makes a plain ListViewItem: its texts go into an item of this type.
+            if (item == null)
+            {
+                item = new CatalogListViewItem { Text = copy.Text, Name = copy.Name, ImageIndex = copy.ImageIndex, Tag = copy.Tag, ToolTipText = copy.ToolTipText };
+                while (item.SubItems.Count > 1)
+                    item.SubItems.RemoveAt(1);
+                for (int i = 1; i < copy.SubItems.Count; i++)
+                    item.SubItems.Add(copy.SubItems[i].Text);
+            }
             item.folderItem= folderItem;
             item.shellItemType= shellItemType;
 
