@@ -324,6 +324,8 @@ namespace Torvolio.ZenlaFen
                 view.ShowDialog();
             } else {
                 view.Show();
+                // Mono leaves the child that was active before active: the new view is made the active one.
+                view.Activate();
             }
             return view;
         }
