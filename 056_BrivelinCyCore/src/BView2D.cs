@@ -50,6 +50,18 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
+		/// After loading, the foil's 2D view opens again with its view manager, id, active foil and placement
+		/// (its subclasses then set up their own window).
+		/// </summary>
+		public override void OnDeserializationFinished()
+		{
+			base.OnDeserializationFinished();
+			ViewMan2D viewMan = this.objectDocument != null ? this.objectDocument.ViewManContainer.GetByKey(this.viewManGuid) as ViewMan2D : null;
+			if (this.view == null && viewMan != null)
+				this.view = Application.MDIParent.RecreateView(this.objectDocument, viewMan, this.viewGuid, this.formProps, this.activeFoilGuid, this);
+		}
+
+		/// <summary>
 		/// The zoom and scroll position the view had when the document was saved (Empty for a view
 		/// never saved); the view opens with it again.
 		/// </summary>

@@ -1,9 +1,17 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using System.Windows.Forms;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Elements;
+using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
+using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.Graphics2D;
+using Torvolio.CyCore.Serialization;
+using Torvolio.CyGUI;
+using Torvolio.PrilaZo.IO;
 using Torvolio.CyMath;
 using Torvolio.Tests;
 using Xunit;
@@ -13,6 +21,52 @@ namespace Torvolio.ZenlaFen.Tests
 {
     public class DocumentTests
     {
+        /// <summary>A new document with lines, a rectangle, walls and the thermal bridge detail of its view is
+        /// written as the code's writer writes it behind the demo check (Save itself refuses in the demo), closed,
+        /// and read back by File/Open through the program's open dialog (name typed, OK): the same objects, the
+        /// detail in its 2D view.</summary>
+        [Fact]
+        public void AWrittenDocumentIsReadBackThroughTheOpenDialog()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = CyApp.ActiveDocument;
+                BFoil foil = CyApp.ActiveFoil;
+                doc.Insert(new BaseLine(doc, false, new Vector3(0, 0, 0), new Vector3(4, 0, 0), new Line2DProperties(typeof(BaseLine))), foil);
+                doc.Insert(new BaseLine(doc, false, new Vector3(0, 1, 0), new Vector3(4, 1, 0), new Line2DProperties(typeof(BaseLine))), foil);
+                doc.Insert(new BaseRect(doc, false, new Vector3(0, 0, 0), new Vector3(2, 0, 0), new Vector3(2, 1, 0), new Vector3(0, 1, 0),
+                    new Filled2DProperties(typeof(BaseRect), 0, Filled2DType.Rectangle)), foil);
+                BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
+                BasePropertiesCollList wallProps = CyApp.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
+                doc.Insert(new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, wallProps), story.CurrentFoil, "Wall");
+                doc.Insert(new BaseWall(doc, story, new Vector3(5, 0, 0), new Vector3(5, 4, 0), 0, 0, wallProps), story.CurrentFoil, "Wall");
+                string[] objects = ObjectTypes(doc);
+
+                IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
+                // The dialog takes a typed name of the working folder as it is (a full path here has the dialog's invalid '/').
+                string file = Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension;
+                try
+                {
+                    Assert.True(writer.Write(doc, file, true));
+                    ProgramWindow.Answering(NoOrOK, () => window.InvokeToolClickEvent("Close"));
+                    Assert.DoesNotContain(doc, CyApp.DocList.Cast<Document>());
+
+                    List<string> boxes = ProgramWindow.Answering(TypeInOpenDialog(file), () => window.InvokeToolClickEvent("Open"));
+
+                    Assert.Single(boxes);
+                    Document back = Assert.Single(CyApp.DocList.Cast<Document>(), d => d.DocumentFileName != null && Path.GetFileName(d.DocumentFileName) == file);
+                    Assert.Equal(objects, ObjectTypes(back));
+                    View2D view = Assert.IsType<View2D>(Assert.Single(back.Views.Cast<IView>()));
+                    Assert.Contains(view.ViewMap.ViewFoil.BaseObjectList.Cast<object>(), o => o.GetType().FullName == "Brivelin.PlugIns.PsiTherm.Elements.PsiDetailElement");
+                }
+                finally
+                {
+                    File.Delete(file);
+                }
+            });
+        }
+
         /// <summary>Closing a document's last view takes the document out of the list (its save question
         /// answered No); the active document is no longer it.</summary>
         [Fact]
@@ -56,6 +110,26 @@ namespace Torvolio.ZenlaFen.Tests
         {
             return ProgramWindow.AllControls(form).OfType<Button>().OrderBy(b => b.Text.Replace("&", "") == "No" ? 0 : 1)
                 .FirstOrDefault(b => b.Text.Replace("&", "") == "No" || b.Text.Replace("&", "") == "OK");
+        }
+
+        /// <summary>The user of the open dialog: types the name and clicks OK (other boxes: their first button).</summary>
+        static Func<Form, Button> TypeInOpenDialog(string file)
+        {
+            return form =>
+            {
+                if (form is CyOpenFileDialog)
+                {
+                    ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
+                    return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
+                }
+                return ProgramWindow.AllControls(form).OfType<Button>().First();
+            };
+        }
+
+        static string[] ObjectTypes(Document doc)
+        {
+            return doc.GetSelectableFoils().Cast<BFoil>().SelectMany(f => f.BaseObjectList.Cast<object>())
+                .Select(o => o.GetType().Name).OrderBy(n => n).ToArray();
         }
     }
 }
