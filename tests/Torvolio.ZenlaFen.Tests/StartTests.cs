@@ -61,7 +61,8 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Contains(toolbars.Toolbars.Cast<UltraToolbar>(), t => t.Visible && t.Key != "MainMenubar");
 
                 Assert.NotEmpty(controls.OfType<UltraStatusBar>().Single().Panels);
-                Assert.True(controls.OfType<Catalog>().Single().Visible);
+                // The catalog's panel is in front until a File/New (of a test run before this one) brings the documents'.
+                Assert.True(controls.OfType<Catalog>().Single().Visible || CyApp.DocList.Count > 0);
                 DocumentViewer documents = controls.OfType<DocumentViewer>().Single();
 
                 // With the plug-ins' kinds of project registered, File/New asks for one: OK takes the first.
