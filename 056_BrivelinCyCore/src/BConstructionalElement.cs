@@ -261,10 +261,25 @@ namespace Torvolio.CyCore
 		/// </summary>
 		public override ISceneNode GetVisualizationObject()
 		{
-			if (this.visualizationObject == null)
-				this.CreateVisualizationObject();
+			// While the node is made, the elements that ask for it on the way (a window construction building its
+			// solids) get the node as it stands.
+			if (this.visualizationObject == null && !this.makingVisualizationObject)
+			{
+				this.makingVisualizationObject = true;
+				try
+				{
+					this.CreateVisualizationObject();
+				}
+				finally
+				{
+					this.makingVisualizationObject = false;
+				}
+			}
 			return this.visualizationObject;
 		}
+
+		[NonSerialized]
+		private bool makingVisualizationObject;
 
 		/// <summary>
 		/// Releases the materials taken from the scene node and empties the list.

@@ -95,8 +95,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 }, () => Click(view, new Point(300, 200)));
                 Assert.Single(asked);
                 BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
-                // the typed length is that of the wall side the input goes by
-                Assert.InRange(wall.Length, 5.0 - 0.4, 5.0 + 0.4);
+                // the typed length is that of a wall side the input goes by; the centre line is longer by the ends
+                Assert.InRange(wall.Length, 5.0, 5.0 + 3 * wall.Thickness);
                 Vector3 start = map.DCtoWC(new Point(100, 200));
                 Assert.True(Math.Min(wall.CenterLine.p1.GetDistanceTo(start), wall.CenterLine.p2.GetDistanceTo(start)) < 0.5);
                 Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());
