@@ -4,9 +4,8 @@ namespace Torvolio.CyCore.Measurement
 {
 	/// <summary>
 	/// What a multi measure (<see cref="BMeasureMulti"/>) shows, and which points one of its chains
-	/// measures. The properties page names some of them in other words: <see cref="Edges"/> are the
-	/// outer walls, <see cref="Opening"/> the openings, <see cref="InnerWall"/> the points on the inner
-	/// side of the walls (the doors in it) and <see cref="Sum"/> the total.
+	/// measures. <see cref="Edges"/>, <see cref="InnerWall"/>, <see cref="Opening"/> and <see cref="Sum"/>
+	/// are the choices of the multi measure's properties page.
 	/// </summary>
 	[Flags]
 	public enum MultiMeasureDisplayOptions
@@ -26,9 +25,13 @@ namespace Torvolio.CyCore.Measurement
 		Openings = 32,
 		/// <summary>The outer walls meeting the measured side.</summary>
 		OuterWalls = 64,
-		Edges = OuterWalls,
-		InnerWall = Doors,
-		Opening = Openings,
-		Sum = Total
+		/// <summary>Measure the building edges.</summary>
+		Edges = 128,
+		/// <summary>Measure the inner walls.</summary>
+		InnerWall = 256,
+		/// <summary>Measure the openings.</summary>
+		Opening = 512,
+		/// <summary>Measure the overall length.</summary>
+		Sum = 1024
 	}
 }

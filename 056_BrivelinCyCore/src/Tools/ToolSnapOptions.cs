@@ -11,9 +11,9 @@ namespace Torvolio.CyCore.Tools
 		None = 0,
 		/// <summary>the snap source is snapped on the others as they offer</summary>
 		Normal = 1,
-		/// <summary>as <see cref="Normal"/></summary>
-		Default = Normal,
 		/// <summary>the snap source is snapped along the tool's restricted direction only</summary>
-		RestrictedDirections = 2
+		RestrictedDirections = 2,
+		/// <summary>the snap source is snapped as the tool's snap settings say by default</summary>
+		Default = 3
 	}
 }
