@@ -248,9 +248,13 @@ namespace Torvolio.CyCore
 			get { return this.solidFacePolys; }
 		}
 
+		/// <summary>
+		/// The element's scene node, made from its solids when it has none yet (derived elements
+		/// finish the new node after this call).
+		/// </summary>
 		public override ISceneNode GetVisualizationObject()
 		{
-			return this.visualizationObject;
+			return this.visualizationObject ?? this.CreateVisualizationObject();
 		}
 
 		/// <summary>

@@ -138,5 +138,27 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.IsType<BaseWindowConstruction>(window1);
             });
         }
+
+        /// <summary>The railing tool (polyline) takes a railing's path along three points, its options panel up;
+        /// ended by a double click, it inserts the railing of the dialog (its end object from the catalog) along
+        /// them.</summary>
+        [Fact]
+        public void RailingToolInsertsARailingAlongThreePoints()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "ToolHandRail", "HandrailToolPolyLines");
+                Assert.Equal("RailingToolPolygon", CyApp.ActiveDocument.ToolStack.Peek().GetType().Name);
+                ProgramWindow.Point(0, 0);
+                ProgramWindow.Point(4, 0);
+                ProgramWindow.Point(4, 3);
+                List<string> answered = ProgramWindow.Answering("OK", () => ((ViewMapGeo)view.ViewMap).OnDoubleClick(view, EventArgs.Empty));
+                Assert.Single(answered);
+                BaseRailing railing = Inserted<BaseRailing>(view).Single();
+                Assert.Equal(2, railing.RailingProps.Path.Count);
+                AssertNear(new Vector3(4, 3, 0), railing.RailingProps.InputPoly.Points[2]);
+            });
+        }
     }
 }

@@ -67,22 +67,31 @@ namespace Torvolio.ZenlaFen.Tests
             Assert.Empty(missing);
         }
 
-        /// <summary>File > Document Properties opens the document's page, showing the document's name; OK closes it.</summary>
+        /// <summary>File > Document Properties opens the document's page, showing the document's name; a name typed
+        /// there renames the document with OK, and an empty one is taken as typed (the page checks none), the title
+        /// bar (program - document - [active view]) showing it.</summary>
         [Fact]
-        public void DocumentPropertiesOpenTheDocumentsPage()
+        public void DocumentPropertiesRenameTheDocument()
         {
             ProgramWindow.Run(window =>
             {
                 NewDocument(window);
-                string shown = null;
-                List<string> answered = ProgramWindow.Answering(form =>
+                foreach (string name in new[] { "Haus Berger", "" })
                 {
-                    Control page = ProgramWindow.AllControls(form).First(c => c.GetType().Name == "DocumentDataPage");
-                    shown = ProgramWindow.AllControls(page).OfType<TextBox>().First(t => t.Name == "txtName").Text;
-                    return ProgramWindow.AllControls(form).OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
-                }, () => window.InvokeToolClickEvent("DocumentProperties"));
-                Assert.Single(answered);
-                Assert.Equal(CyApp.ActiveDocument.DocumentName, shown);
+                    string shown = null;
+                    List<string> answered = ProgramWindow.Answering(form =>
+                    {
+                        Control page = ProgramWindow.AllControls(form).First(c => c.GetType().Name == "DocumentDataPage");
+                        TextBox txtName = ProgramWindow.AllControls(page).OfType<TextBox>().First(t => t.Name == "txtName");
+                        shown = txtName.Text;
+                        txtName.Text = name;
+                        return ProgramWindow.AllControls(form).OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+                    }, () => window.InvokeToolClickEvent("DocumentProperties"));
+                    Assert.Single(answered);
+                    Assert.NotEqual(name, shown);
+                    Assert.Equal(name, CyApp.ActiveDocument.DocumentName);
+                    Assert.Contains(" - " + name + " - [", window.Text);
+                }
             });
         }
 
@@ -124,34 +133,6 @@ namespace Torvolio.ZenlaFen.Tests
                 int buildings = explorer.Nodes().Count(n => n.Tag is BBuilding);
                 ClickOn(explorer, Node(explorer, typeof(Torvolio.CyCore.Document)), "NewBuilding");
                 Assert.Equal(buildings + 1, explorer.Nodes().Count(n => n.Tag is BBuilding));
-            });
-        }
-
-        /// <summary>The railing tool (polyline) takes a railing's path along three points, its options panel up.</summary>
-        [Fact]
-        public void RailingToolTakesAPathAlongThreePoints()
-        {
-            ProgramWindow.Run(window =>
-            {
-                NewDocument(window);
-                Type helper = AppDomain.CurrentDomain.GetAssemblies().Single(a => a.GetName().Name == "Torvolio.PlugIns.ConstructionalParts")
-                    .GetType("Torvolio.PlugIns.ConstructionalParts.ResourceHelper");
-                Func<string, Guid> id = name => (Guid)helper.GetMethod("GetGuid", new[] { typeof(string) }).Invoke(null, new object[] { name });
-                // The handrail's polyline mode as the plug-in handed it to the window (its category's tools; the window
-                // gives specialized tools no toolbar button yet), clicked in the active view.
-                var categories = (System.Collections.IDictionary)typeof(MDIParent).GetField("categoriesById", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(window);
-                Torvolio.CyCore.PlugIn.ToolsData polyline = categories.Values.Cast<Torvolio.CyCore.PlugIn.CategoryToolsData>()
-                    .SelectMany(c => c.CategoryTools.Cast<Torvolio.CyCore.PlugIn.ToolsData>()).Single(t => t.ToolID == id("ToolHandRail"))
-                    .SubOrHowTools.Cast<Torvolio.CyCore.PlugIn.ToolsData>().Single(t => t.ToolID == id("HandrailToolPolyLines"));
-                polyline.ToolClickHandler(CyApp.ActiveView, polyline.ToolID);
-                Assert.Equal("RailingToolPolygon", CyApp.ActiveDocument.ToolStack.Peek().GetType().Name);
-                ProgramWindow.Point(0, 0);
-                ProgramWindow.Point(4000, 0);
-                ProgramWindow.Point(4000, 3000);
-                // The tool keeps collecting: its options panel came up with the first point, the three points stand.
-                Torvolio.CyCore.Tools.ToolPolygon tool = Assert.IsAssignableFrom<Torvolio.CyCore.Tools.ToolPolygon>(CyApp.ActiveDocument.ToolStack.Peek());
-                Assert.Equal(3, tool.Poly.PointCount);
-                Assert.Equal(3000, tool.Poly.Points[2].y, 6);
             });
         }
 

@@ -2234,6 +2234,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 			this.finalObjectButton.Click += new System.EventHandler(this.showObject_Click);
 			this.segmentObjectButton.Click += new System.EventHandler(this.showObject_Click);
 			this.FinishingDialogPage += new CyFinishDialogEventHandler(this.OnFinishingDialogPage);
+			// The tab pages that the page shows, removes and selects as the railing's data asks.
+			this.m_BaseSettingsTabCtrl.TabPages.AddRange(new TabPage[] { this.m_RailingTab, this.m_SegmentsTab, this.m_PoleTab, this.m_FillingTab });
+			this.m_FillingTabCtrl.TabPages.AddRange(new TabPage[] { this.m_TubeTab, this.m_BarTab, this.m_PanelTab });
 			this.Name = "BaseRailingPropertiesPage";
 			this.Text = ResourceHelper.GetString("BaseRailingPropertiesPage.Text");
 			this.Size = new System.Drawing.Size(352, top + 8);

@@ -697,6 +697,27 @@ namespace Torvolio.CyGUI.Base
 			return e.Success;
 		}
 
+		/// <summary>
+		/// A text typed into a text box of the page, also in its group boxes and panels, raises the
+		/// page's DialogPageChanging, so closing or applying the page copies it into the data.
+		/// </summary>
+		protected override void OnControlAdded(ControlEventArgs e)
+		{
+			base.OnControlAdded(e);
+			JoinTextBoxes(e.Control);
+		}
+
+		private void JoinTextBoxes(Control control)
+		{
+			if (control is CyDialogPage)
+				return;
+			if (control is TextBoxBase)
+				control.TextChanged += delegate(object sender, EventArgs e) { DialogPageChanging(sender, e); };
+			control.ControlAdded += delegate(object sender, ControlEventArgs e) { JoinTextBoxes(e.Control); };
+			foreach (Control child in control.Controls)
+				JoinTextBoxes(child);
+		}
+
 		protected override void OnResize(EventArgs e)
 		{
 			base.OnResize(e);
