@@ -61,6 +61,16 @@ namespace Brivelin.PlugIns.PsiTherm
         ResourceHelper.GetString(MyString.d(10046))));
     }
 
+    private static void OnToolSuperElementRect(IView view, Guid id)
+    {
+      pushTool(view, v => new ToolSuperElementRect(v.Document, v.ActiveFoil, ResourceHelper.GetString("strToolBoxNet")));
+    }
+
+    private static void OnToolSuperElementPoly(IView view, Guid id)
+    {
+      pushTool(view, v => new ToolSuperElementPoly(v.Document, v.ActiveFoil, ResourceHelper.GetString("strToolBoxNetPoly")));
+    }
+
     private static void OnToolHeatSource(IView view, Guid id)
     {
       pushTool(view, v => new ToolHeatSource(v.Document, v.ActiveFoil,

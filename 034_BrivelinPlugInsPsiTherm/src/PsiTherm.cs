@@ -534,12 +534,12 @@ namespace Brivelin.PlugIns.PsiTherm
 
 		private void OnInsertCommandClickRect(IView activeView, Guid toolId)
 		{
-			OnToolEvenCreateTEwall(activeView, toolId);
+			OnToolSuperElementRect(activeView, toolId);
 		}
 
 		private void OnInsertCommandClickPoly(IView activeView, Guid toolId)
 		{
-			OnToolEvenCreateTEwall(activeView, toolId);
+			OnToolSuperElementPoly(activeView, toolId);
 		}
 
 		private void OnInsertCommandClickCross(IView activeView, Guid toolId)

@@ -8,6 +8,9 @@ namespace Brivelin.PlugIns.PsiTherm
   {
     automatic,
     din4108,
-    freeDefination
+    freeDefination,
+    // The kinds the C1 assistant's templates name.
+    Celsius,
+    eTOCD_RiEi
   }
 }

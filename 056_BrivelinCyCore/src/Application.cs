@@ -1420,6 +1420,10 @@ namespace Torvolio.CyCore
 		/// <param name="activeView">activeView</param>
 		public static void OnMdiChildActivate(IView activeView)
 		{
+			// A view passed in that is not the window's active child yet (a plug-in's new view) becomes it.
+			System.Windows.Forms.Form child = activeView as System.Windows.Forms.Form;
+			if (child != null && child.IsMdiChild && child.MdiParent.ActiveMdiChild != child)
+				child.Activate();
 			// Without the concrete DocumentManager no events are fired and nothing is tracked.
 			DocumentManager docManager = DocManager as DocumentManager;
 

@@ -45,7 +45,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(9))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatArea(Area1, Mat_ETstrich, False, eMeshDensity.gross, False)
+            TmpPsiDetail.CreateHeatArea(Area1, Mat_ETstrich, False, eMeshDensity.coarse, False)
 
             'Stahlbeton-MIW
             Dim Area2 As New Geo2D.Poly2
@@ -55,7 +55,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(8))
                 .AddPoint(Punkt(5))
             End With
-            TmpPsiDetail.CreateHeatArea(Area2, Mat_Stahlbeton, False, eMeshDensity.tenuous, False)
+            TmpPsiDetail.CreateHeatArea(Area2, Mat_Stahlbeton, False, eMeshDensity.dense, False)
 
             'Dämmung-MIW
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(1), Punkt(2), Punkt(5))
@@ -68,7 +68,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(4))
                 .AddPoint(Punkt(9))
             End With
-            TmpPsiDetail.CreateHeatArea(Area3, Mat_Daemmung, False, eMeshDensity.gross, False)
+            TmpPsiDetail.CreateHeatArea(Area3, Mat_Daemmung, False, eMeshDensity.coarse, False)
 
             'Dämmung-MAW
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(8), Punkt(4), Punkt(10))
@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(52))
                 .AddPoint(Punkt(53))
             End With
-            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.middle, False)
+            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.normal, False)
 
 
             'Dämung Fensterbank
@@ -93,7 +93,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(22))
                 .AddPoint(Punkt(23))
             End With
-            TmpPsiDetail.CreateHeatArea(Area6, Mat_Mauerwerk_YTONG_WM, False, eMeshDensity.middle, False)
+            TmpPsiDetail.CreateHeatArea(Area6, Mat_Mauerwerk_YTONG_WM, False, eMeshDensity.normal, False)
 
 
             'RB-Bereich außen1
@@ -104,7 +104,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(32))
                 .AddPoint(Punkt(33))
             End With
-            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.tenuous, False)
+            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.dense, False)
 
             'Dämmung Sturzbereich
             Dim Area8 As New Geo2D.Poly2
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(62))
                 .AddPoint(Punkt(63))
             End With
-            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_Sturz, False, eMeshDensity.gross, False)
+            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_Sturz, False, eMeshDensity.coarse, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(60), Punkt(61), Punkt(63))
 
             'Dämmung Sturzbereich zu 7
@@ -125,7 +125,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(72))
                 .AddPoint(Punkt(73))
             End With
-            TmpPsiDetail.CreateHeatArea(Area9, Mat_Daemmung_Sturz, False, eMeshDensity.gross, False)
+            TmpPsiDetail.CreateHeatArea(Area9, Mat_Daemmung_Sturz, False, eMeshDensity.coarse, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(70), Punkt(73), Punkt(71))
 
             '5. Randbedingungen festlegen  
@@ -137,28 +137,28 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(31))
                 .AddPoint(Punkt(32))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.outside, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.StreetFrontBezug, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             'Adiabat-Fenster
             Dim R2_Rand As New Geo2D.Poly2
             With R2_Rand
                 .AddPoint(Punkt(23))
                 .AddPoint(Punkt(1))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'Adiabat- Boden
             Dim R3_Rand As New Geo2D.Poly2
             With R3_Rand
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
             'RB 4-Erdreich
             Dim B4_strich_R4_Rand As New Geo2D.Poly2
             With B4_strich_R4_Rand
                 .AddPoint(Punkt(72))
                 .AddPoint(Punkt(63))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.earth, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Ground, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             '6. U-Wert-Kennzeichnung und Vorgabewert festlegen
             Call TmpPsiDetail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1)
@@ -167,9 +167,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Rechenart festlegen
             Select Case Art_Berechnung
                 Case 0, 1
-                    TmpPsiDetail.CalculationType = eCalculationType.psiValue
+                    TmpPsiDetail.CalculationType = eCalculationType.Temperature
                 Case 2
-                    TmpPsiDetail.CalculationType = eCalculationType.fRSI
+                    TmpPsiDetail.CalculationType = eCalculationType.LinearMode
             End Select
 
             'Bemaßungen einfügen
@@ -431,7 +431,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(9))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatArea(Area1, Mat_Ausgleichsestrich, False, eMeshDensity.gross, False)
+            TmpPsiDetail.CreateHeatArea(Area1, Mat_Ausgleichsestrich, False, eMeshDensity.coarse, False)
 
             'Dämmung
             Dim Area2 As New Geo2D.Poly2
@@ -441,7 +441,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(8))
                 .AddPoint(Punkt(5))
             End With
-            TmpPsiDetail.CreateHeatArea(Area2, Mat_Daemmung, False, eMeshDensity.tenuous, False)
+            TmpPsiDetail.CreateHeatArea(Area2, Mat_Daemmung, False, eMeshDensity.dense, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
             'Stahlbeton
@@ -452,7 +452,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(4))
                 .AddPoint(Punkt(9))
             End With
-            TmpPsiDetail.CreateHeatArea(Area3, Mat_d_Stahlbeton, False, eMeshDensity.gross, False)
+            TmpPsiDetail.CreateHeatArea(Area3, Mat_d_Stahlbeton, False, eMeshDensity.coarse, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(8), Punkt(4), Punkt(10))
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -466,7 +466,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(55))
                 .AddPoint(Punkt(56))
             End With
-            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.middle, False)
+            TmpPsiDetail.CreateHeatArea(Area4, Mat_Putz, False, eMeshDensity.normal, False)
 
             'RAdialdämmung
             Dim Area5 As New Geo2D.Poly2
@@ -479,7 +479,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(59))
                 .AddPoint(Punkt(60))
             End With
-            TmpPsiDetail.CreateHeatArea(Area5, Mat_Auswahl, True, eMeshDensity.middle, False)
+            TmpPsiDetail.CreateHeatArea(Area5, Mat_Auswahl, True, eMeshDensity.normal, False)
 
             Dim Area6 As New Geo2D.Poly2
             With Area6
@@ -488,7 +488,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(22))
                 .AddPoint(Punkt(23))
             End With
-            TmpPsiDetail.CreateHeatArea(Area6, Mat_Beton, False, eMeshDensity.middle, False)
+            TmpPsiDetail.CreateHeatArea(Area6, Mat_Beton, False, eMeshDensity.normal, False)
 
             'RB-Bereich außen
             Dim Area7 As New Geo2D.Poly2
@@ -498,7 +498,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(32))
                 .AddPoint(Punkt(33))
             End With
-            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.tenuous, False)
+            TmpPsiDetail.CreateHeatArea(Area7, Mat_Rollladenkasten, False, eMeshDensity.dense, False)
 
             'Dämmung Sturzbereich
             Dim Area8 As New Geo2D.Poly2
@@ -508,7 +508,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(72))
                 .AddPoint(Punkt(73))
             End With
-            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_F, False, eMeshDensity.gross, False)
+            TmpPsiDetail.CreateHeatArea(Area8, Mat_Daemmung_F, False, eMeshDensity.coarse, False)
             Call Daemmung_einfuegen(TmpPsiDetail, Punkt(70), Punkt(73), Punkt(71))
 
             '5. Randbedingungen festlegen  
@@ -524,7 +524,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(31))
                 .AddPoint(Punkt(32))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.outside, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.StreetFrontBezug, B6_strich_R6_Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Adiabat-Fenster
             Dim R2_Rand As New Geo2D.Poly2
@@ -532,7 +532,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(23))
                 .AddPoint(Punkt(1))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R2_Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Adiabat- Boden
             Dim R3_Rand As New Geo2D.Poly2
@@ -540,7 +540,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.inside, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Normal, R3_Rand, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             'RB 4-Erdreich
             Dim B4_strich_R4_Rand As New Geo2D.Poly2
@@ -552,7 +552,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(51))
                 .AddPoint(Punkt(50))
             End With
-            TmpPsiDetail.CreateHeatBoundary(BoundaryType.earth, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            TmpPsiDetail.CreateHeatBoundary(BoundaryType.Ground, B4_strich_R4_Rand, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             '6. U-Wert-Kennzeichnung und Vorgabewert festlegen
             Call TmpPsiDetail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1)
@@ -561,9 +561,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Rechenart festlegen
             Select Case Art_Berechnung
                 Case 0, 1
-                    TmpPsiDetail.CalculationType = eCalculationType.psiValue
+                    TmpPsiDetail.CalculationType = eCalculationType.Temperature
                 Case 2
-                    TmpPsiDetail.CalculationType = eCalculationType.fRSI
+                    TmpPsiDetail.CalculationType = eCalculationType.LinearMode
             End Select
 
             'Bemaßungen einfügen

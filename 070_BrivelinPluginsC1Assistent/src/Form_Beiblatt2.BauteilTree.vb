@@ -68,4 +68,37 @@ Partial Public Class Form_Beiblatt2
         Next
     End Sub
 
+    ''' <summary>The entry chosen in one of the trees (its position in VB_NavLabel), 0 for none.</summary>
+    Private Auswahl_Eintrag As Integer
+
+    ''' <summary>
+    ''' Selecting an entry in a tree shows its details and makes it the chosen one.
+    ''' </summary>
+    Private Sub BauteilTree_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BauteilTreeInnenwand.SelectedIndexChanged, BauteilTreeMonolitisch.SelectedIndexChanged, BauteilTreeAussengedaemmt.SelectedIndexChanged, BauteilTreeZweischalig.SelectedIndexChanged, BauteilTreeHolzbauweise.SelectedIndexChanged
+        Dim Knoten As Node = TryCast(CType(sender, AdvTree).SelectedNode, Node)
+        If Knoten Is Nothing Then Return
+        Auswahl_Eintrag = CInt(Knoten.Tag)
+        BauteilTree_Auswerten(Knoten.Name)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the chosen entry's detail in the thermal bridge builder of its building area (Katalog), as the area
+    ''' picker does, and closes the form; without a chosen entry nothing opens.
+    ''' </summary>
+    Private Sub Button_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_OK.Click
+        If Auswahl_Eintrag < 1 Then Return
+        Dim FormWarm As New Form_Waermebruecke_bauen(CInt(Val(VB_NavLabel(Auswahl_Eintrag).Katalog)))
+        FormWarm.Text = VB_NavLabel(Auswahl_Eintrag).Bezeichnung
+        FormWarm.ShowDialog()
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Closes the form without opening a detail.
+    ''' </summary>
+    Private Sub Button_Abbrechen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Abbrechen.Click
+        Me.Close()
+    End Sub
+
 End Class

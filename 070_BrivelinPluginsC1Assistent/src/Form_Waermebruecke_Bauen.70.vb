@@ -76,7 +76,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Estrich.AddPoint(Punkt(6))
             HA_Estrich.AddPoint(Punkt(9))
             HA_Estrich.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatArea(HA_Estrich, AussenMauerwerk_Ziegel30, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(HA_Estrich, AussenMauerwerk_Ziegel30, False, eMeshDensity.high, False)
 
             ' Fläche Dämmung
             Dim HA_Daemmung_TD_0400 As New Poly2
@@ -84,7 +84,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Daemmung_TD_0400.AddPoint(Punkt(2))
             HA_Daemmung_TD_0400.AddPoint(Punkt(8))
             HA_Daemmung_TD_0400.AddPoint(Punkt(5))
-            PsiDetail.CreateHeatArea(HA_Daemmung_TD_0400, Estrich_Daemm, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Daemmung_TD_0400, Estrich_Daemm, False, eMeshDensity.low, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
@@ -94,7 +94,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Daemmung_WA_0040.AddPoint(Punkt(8))
             HA_Daemmung_WA_0040.AddPoint(Punkt(4))
             HA_Daemmung_WA_0040.AddPoint(Punkt(9))
-            PsiDetail.CreateHeatArea(HA_Daemmung_WA_0040, Daemmung_TD_0400, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(HA_Daemmung_WA_0040, Daemmung_TD_0400, False, eMeshDensity.high, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(PsiDetail, Punkt(7), Punkt(10), Punkt(9))
@@ -105,14 +105,14 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Decke.AddPoint(Punkt(21))
             HA_Decke.AddPoint(Punkt(22))
             HA_Decke.AddPoint(Punkt(23))
-            PsiDetail.CreateHeatArea(HA_Decke, Mauerwerk_Ziegel, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Decke, Mauerwerk_Ziegel, False, eMeshDensity.low, False)
             ' Fläche Mauerwerk
             Dim HA_Mauerwerk As New Poly2
             HA_Mauerwerk.AddPoint(Punkt(30))
             HA_Mauerwerk.AddPoint(Punkt(31))
             HA_Mauerwerk.AddPoint(Punkt(32))
             HA_Mauerwerk.AddPoint(Punkt(33))
-            PsiDetail.CreateHeatArea(HA_Mauerwerk, Mauerwerk_Ziegel_mittig, False, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(HA_Mauerwerk, Mauerwerk_Ziegel_mittig, False, eMeshDensity.ultrahigh, False)
 
             ' Fläche Estrich_Daemmung
             Dim HA_Estrich_Daemmung As New Poly2
@@ -120,7 +120,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Estrich_Daemmung.AddPoint(Punkt(42))
             HA_Estrich_Daemmung.AddPoint(Punkt(45))
             HA_Estrich_Daemmung.AddPoint(Punkt(44))
-            PsiDetail.CreateHeatArea(HA_Estrich_Daemmung, Estrich_24, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(HA_Estrich_Daemmung, Estrich_24, False, eMeshDensity.high, False)
             Daemmung_einfuegen(PsiDetail, Punkt(44), Punkt(43), Punkt(45))
 
             ' Fläche Estrich_Decke
@@ -129,7 +129,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Estrich_Decke.AddPoint(Punkt(89))
             HA_Estrich_Decke.AddPoint(Punkt(88))
             HA_Estrich_Decke.AddPoint(Punkt(83))
-            PsiDetail.CreateHeatArea(HA_Estrich_Decke, Daemmung_unsichtbar, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(HA_Estrich_Decke, Daemmung_unsichtbar, False, eMeshDensity.high, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(72), Punkt(89), Punkt(83))
 
@@ -139,35 +139,35 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Putz.AddPoint(Punkt(51))
             HA_Putz.AddPoint(Punkt(52))
             HA_Putz.AddPoint(Punkt(53))
-            PsiDetail.CreateHeatArea(HA_Putz, Putz_15, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Putz, Putz_15, False, eMeshDensity.low, False)
 
             Dim HA_Decke_FB1 As New Poly2
             HA_Decke_FB1.AddPoint(Punkt(100))
             HA_Decke_FB1.AddPoint(Punkt(101))
             HA_Decke_FB1.AddPoint(Punkt(102))
             HA_Decke_FB1.AddPoint(Punkt(103))
-            PsiDetail.CreateHeatArea(HA_Decke_FB1, Decke_Ytong_175, False, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(HA_Decke_FB1, Decke_Ytong_175, False, eMeshDensity.ultrahigh, False)
 
             Dim HA_Decke_FB2 As New Poly2
             HA_Decke_FB2.AddPoint(Punkt(140))
             HA_Decke_FB2.AddPoint(Punkt(141))
             HA_Decke_FB2.AddPoint(Punkt(142))
             HA_Decke_FB2.AddPoint(Punkt(143))
-            PsiDetail.CreateHeatArea(HA_Decke_FB2, Putz_15, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Decke_FB2, Putz_15, False, eMeshDensity.low, False)
 
             Dim HA_Decke_FB3 As New Poly2
             HA_Decke_FB3.AddPoint(Punkt(130))
             HA_Decke_FB3.AddPoint(Punkt(131))
             HA_Decke_FB3.AddPoint(Punkt(132))
             HA_Decke_FB3.AddPoint(Punkt(133))
-            PsiDetail.CreateHeatArea(HA_Decke_FB3, Mauerwerk_Ziegel_mittig, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(HA_Decke_FB3, Mauerwerk_Ziegel_mittig, False, eMeshDensity.high, False)
 
             Dim HA_Decke_FB4 As New Poly2
             HA_Decke_FB4.AddPoint(Punkt(110))
             HA_Decke_FB4.AddPoint(Punkt(111))
             HA_Decke_FB4.AddPoint(Punkt(112))
             HA_Decke_FB4.AddPoint(Punkt(113))
-            PsiDetail.CreateHeatArea(HA_Decke_FB4, Mauerwerk_Ziegel_unsichtbar_30, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(HA_Decke_FB4, Mauerwerk_Ziegel_unsichtbar_30, False, eMeshDensity.high, False)
 
             'erste Dämmung
             Dim HA_Daemmung_TD_0400_3_1 As New Poly2
@@ -177,7 +177,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Daemmung_TD_0400_3_1.AddPoint(Punkt(57))
             HA_Daemmung_TD_0400_3_1.AddPoint(Punkt(58))
             HA_Daemmung_TD_0400_3_1.AddPoint(Punkt(59))
-            PsiDetail.CreateHeatArea(HA_Daemmung_TD_0400_3_1, Mauerwerk_Ziegel, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Daemmung_TD_0400_3_1, Mauerwerk_Ziegel, False, eMeshDensity.low, False)
 
             'zweite Dämmung
             Dim HA_Daemmung_TD_0400_3_2 As New Poly2
@@ -187,21 +187,21 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Daemmung_TD_0400_3_2.AddPoint(Punkt(65))
             HA_Daemmung_TD_0400_3_2.AddPoint(Punkt(66))
             HA_Daemmung_TD_0400_3_2.AddPoint(Punkt(67))
-            PsiDetail.CreateHeatArea(HA_Daemmung_TD_0400_3_2, Mauerwerk_Ziegel, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Daemmung_TD_0400_3_2, Mauerwerk_Ziegel, False, eMeshDensity.low, False)
 
             Dim HA_Decke_FB4_2 As New Poly2
             HA_Decke_FB4_2.AddPoint(Punkt(70))
             HA_Decke_FB4_2.AddPoint(Punkt(71))
             HA_Decke_FB4_2.AddPoint(Punkt(75))
             HA_Decke_FB4_2.AddPoint(Punkt(74))
-            PsiDetail.CreateHeatArea(HA_Decke_FB4_2, Mauerwerk_Ziegel_unsichtbar_15, False, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(HA_Decke_FB4_2, Mauerwerk_Ziegel_unsichtbar_15, False, eMeshDensity.ultrahigh, False)
 
             Dim HA_Decke_FB5_1 As New Poly2
             HA_Decke_FB5_1.AddPoint(Punkt(72))
             HA_Decke_FB5_1.AddPoint(Punkt(73))
             HA_Decke_FB5_1.AddPoint(Punkt(77))
             HA_Decke_FB5_1.AddPoint(Punkt(76))
-            PsiDetail.CreateHeatArea(HA_Decke_FB5_1, Mauerwerk_Ziegel_15, False, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(HA_Decke_FB5_1, Mauerwerk_Ziegel_15, False, eMeshDensity.ultrahigh, False)
 
             Dim HA_Decke_FB5_2 As New Poly2
             HA_Decke_FB5_2.AddPoint(Punkt(80))
@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Decke_FB5_2.AddPoint(Punkt(85))
             HA_Decke_FB5_2.AddPoint(Punkt(86))
             HA_Decke_FB5_2.AddPoint(Punkt(87))
-            PsiDetail.CreateHeatArea(HA_Decke_FB5_2, Putz_15, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Decke_FB5_2, Putz_15, False, eMeshDensity.low, False)
 
             Dim HA_Decke_void As New Poly2
             HA_Decke_void.AddPoint(Punkt(90))
@@ -219,7 +219,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Decke_void.AddPoint(Punkt(83))
             HA_Decke_void.AddPoint(Punkt(88))
             HA_Decke_void.AddPoint(Punkt(89))
-            PsiDetail.CreateHeatArea(HA_Decke_void, Putz_15, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(HA_Decke_void, Putz_15, False, eMeshDensity.low, False)
 
             Dim HA_Grundplatte As New Poly2
             HA_Grundplatte.AddPoint(Punkt(95))
@@ -227,7 +227,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA_Grundplatte.AddPoint(Punkt(97))
             HA_Grundplatte.AddPoint(Punkt(98))
             ' This is the only heat area here whose last argument is True.
-            PsiDetail.CreateHeatArea(HA_Grundplatte, Fenster, False, eMeshDensity.tenuous, True)
+            PsiDetail.CreateHeatArea(HA_Grundplatte, Fenster, False, eMeshDensity.high, True)
 
             Dim HA_Putz_0_15 As New Poly2
             HA_Putz_0_15.AddPoint(Punkt(150))
@@ -237,7 +237,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Putz_0_15 As IAECMaterial = Auswahl_Material(0).AecMaterial
             ' This is the only heat area here whose third argument is True. It is also the only
             ' one that reads selector slot 0.
-            PsiDetail.CreateHeatArea(HA_Putz_0_15, Putz_0_15, True, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(HA_Putz_0_15, Putz_0_15, True, eMeshDensity.ultrahigh, False)
 
             'Randbedingungen
             Dim Aussen1 As New Poly2
@@ -249,7 +249,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussen1.AddPoint(Punkt(85))
             Aussen1.AddPoint(Punkt(84))
             Aussen1.AddPoint(Punkt(52))
-            PsiDetail.CreateHeatBoundary(BoundaryType.outside, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Radiation, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Innen2 As New Poly2
             Innen2.AddPoint(Punkt(23))
@@ -257,17 +257,17 @@ Partial Public Class Form_Waermebruecke_bauen
             ' All four inner boundary pieces carry the same RB_Innen_2 values. The pieces chain
             ' end to start: Innen2 ends at Punkt(1) where Innen2_1 begins, and Innen2_2 ends at
             ' Punkt(60) where Innen2_3 begins.
-            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_1 As New Poly2
             Innen2_1.AddPoint(Punkt(1))
             Innen2_1.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_2 As New Poly2
             Innen2_2.AddPoint(Punkt(103))
             Innen2_2.AddPoint(Punkt(60))
-            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_3 As New Poly2
             Innen2_3.AddPoint(Punkt(60))
@@ -277,7 +277,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen2_3.AddPoint(Punkt(64))
             Innen2_3.AddPoint(Punkt(63))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Temperature, Innen2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Only Wirkungslaenge(1) to (3) are read, so the array needs at least four entries.
             PsiDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
@@ -288,7 +288,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' CalculationType as the new detail already had it.
             Select Case AuswahlData
                 Case 0, 1
-                    PsiDetail.CalculationType = PsiTherm.eCalculationType.psiValue
+                    PsiDetail.CalculationType = PsiTherm.eCalculationType.psi
                 Case 2
                     PsiDetail.CalculationType = PsiTherm.eCalculationType.FRsi
                 Case Else

@@ -41,14 +41,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Mauerwerk_1.AddPoint(Punkt(2))
             Mauerwerk_1.AddPoint(Punkt(5))
             Mauerwerk_1.AddPoint(Punkt(4))
-            Detail_el.CreateHeatArea(Mauerwerk_1, Auswahl_Material(1).AecMaterial, False, eMeshDensity.gross, False)
+            Detail_el.CreateHeatArea(Mauerwerk_1, Auswahl_Material(1).AecMaterial, False, eMeshDensity.Coarse, False)
 
             Dim Daemmung_1 As New Poly2
             Daemmung_1.AddPoint(Punkt(2))
             Daemmung_1.AddPoint(Punkt(3))
             Daemmung_1.AddPoint(Punkt(6))
             Daemmung_1.AddPoint(Punkt(5))
-            Detail_el.CreateHeatArea(Daemmung_1, Auswahl_Material(2).AecMaterial, False, eMeshDensity.middle, False)
+            Detail_el.CreateHeatArea(Daemmung_1, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Normal, False)
 
             ' BA is the item data of the selected entry, not its list index. Cases 0 and 1 build
             ' the slab variant and case 2 the ceiling variant; any other value gets only the areas
@@ -60,27 +60,27 @@ Partial Public Class Form_Waermebruecke_bauen
                     Stahlbeton_1.AddPoint(Punkt(8))
                     Stahlbeton_1.AddPoint(Punkt(16))
                     Stahlbeton_1.AddPoint(Punkt(19))
-                    Detail_el.CreateHeatArea(Stahlbeton_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Stahlbeton_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Normal, False)
 
                     Dim Stahlbeton_2 As New Poly2
                     Stahlbeton_2.AddPoint(Punkt(9))
                     Stahlbeton_2.AddPoint(Punkt(10))
                     Stahlbeton_2.AddPoint(Punkt(14))
                     Stahlbeton_2.AddPoint(Punkt(13))
-                    Detail_el.CreateHeatArea(Stahlbeton_2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Stahlbeton_2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Normal, False)
 
                     Dim Estrich_2 As New Poly2
                     Estrich_2.AddPoint(Punkt(13))
                     Estrich_2.AddPoint(Punkt(17))
                     Estrich_2.AddPoint(Punkt(18))
                     Estrich_2.AddPoint(Punkt(16))
-                    Detail_el.CreateHeatArea(Estrich_2, Auswahl_Material(6).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Estrich_2, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Normal, False)
 
                     Dim Putz_1 As New Poly2
                     Putz_1.AddPoint(Punkt(7))
                     Putz_1.AddPoint(Punkt(8))
                     Putz_1.AddPoint(Punkt(9))
-                    Detail_el.CreateHeatArea(Putz_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Putz_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Normal, False)
 
                     Dim Erdreich_1 As New Poly2
                     Erdreich_1.AddPoint(Punkt(15))
@@ -96,7 +96,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     ' The soil areas are the only ones here given True as the third argument. This
                     ' ten-point outline shares Punkt(7), (9), (10), (14), (17) and (18) with the
                     ' concrete, plaster and screed areas.
-                    Detail_el.CreateHeatArea(Erdreich_1, Auswahl_Material(0).AecMaterial, True, eMeshDensity.tenuous, False)
+                    Detail_el.CreateHeatArea(Erdreich_1, Auswahl_Material(0).AecMaterial, True, eMeshDensity.Fine, False)
 
                 Case 2 'Kellerdecke
 
@@ -105,27 +105,27 @@ Partial Public Class Form_Waermebruecke_bauen
                     Stahlbeton_1.AddPoint(Punkt(8))
                     Stahlbeton_1.AddPoint(Punkt(16))
                     Stahlbeton_1.AddPoint(Punkt(19))
-                    Detail_el.CreateHeatArea(Stahlbeton_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Stahlbeton_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Normal, False)
 
                     Dim Stahlbeton_2 As New Poly2
                     Stahlbeton_2.AddPoint(Punkt(9))
                     Stahlbeton_2.AddPoint(Punkt(10))
                     Stahlbeton_2.AddPoint(Punkt(14))
                     Stahlbeton_2.AddPoint(Punkt(13))
-                    Detail_el.CreateHeatArea(Stahlbeton_2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Stahlbeton_2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Normal, False)
 
                     Dim Estrich_2 As New Poly2
                     Estrich_2.AddPoint(Punkt(13))
                     Estrich_2.AddPoint(Punkt(17))
                     Estrich_2.AddPoint(Punkt(18))
                     Estrich_2.AddPoint(Punkt(16))
-                    Detail_el.CreateHeatArea(Estrich_2, Auswahl_Material(6).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Estrich_2, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Normal, False)
 
                     Dim Putz_1 As New Poly2
                     Putz_1.AddPoint(Punkt(7))
                     Putz_1.AddPoint(Punkt(8))
                     Putz_1.AddPoint(Punkt(9))
-                    Detail_el.CreateHeatArea(Putz_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+                    Detail_el.CreateHeatArea(Putz_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Normal, False)
 
                     ' This area runs through the same chain of points as the soil outline in cases
                     ' 0 and 1, but starts at Punkt(6) and (21). The soil in this case is left as
@@ -141,14 +141,14 @@ Partial Public Class Form_Waermebruecke_bauen
                     Sturz_1.AddPoint(Punkt(10))
                     Sturz_1.AddPoint(Punkt(9))
                     Sturz_1.AddPoint(Punkt(7))
-                    Detail_el.CreateHeatArea(Sturz_1, Auswahl_Material(7).AecMaterial, False, eMeshDensity.tenuous, False)
+                    Detail_el.CreateHeatArea(Sturz_1, Auswahl_Material(7).AecMaterial, False, eMeshDensity.Fine, False)
 
                     Dim Erdreich_1 As New Poly2
                     Erdreich_1.AddPoint(Punkt(15))
                     Erdreich_1.AddPoint(Punkt(20))
                     Erdreich_1.AddPoint(Punkt(21))
                     Erdreich_1.AddPoint(Punkt(6))
-                    Detail_el.CreateHeatArea(Erdreich_1, Auswahl_Material(0).AecMaterial, True, eMeshDensity.tenuous, False)
+                    Detail_el.CreateHeatArea(Erdreich_1, Auswahl_Material(0).AecMaterial, True, eMeshDensity.Fine, False)
             End Select
 
             ' The areas after End Select are built for every BA value.
@@ -157,21 +157,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_2.AddPoint(Punkt(25))
             Daemmung_2.AddPoint(Punkt(27))
             Daemmung_2.AddPoint(Punkt(26))
-            Detail_el.CreateHeatArea(Daemmung_2, Auswahl_Material(4).AecMaterial, False, eMeshDensity.gross, False)
+            Detail_el.CreateHeatArea(Daemmung_2, Auswahl_Material(4).AecMaterial, False, eMeshDensity.Coarse, False)
 
             Dim Deckenputz As New Poly2
             Deckenputz.AddPoint(Punkt(4))
             Deckenputz.AddPoint(Punkt(26))
             Deckenputz.AddPoint(Punkt(28))
             Deckenputz.AddPoint(Punkt(19))
-            Detail_el.CreateHeatArea(Deckenputz, Auswahl_Material(4).AecMaterial, False, eMeshDensity.middle, False)
+            Detail_el.CreateHeatArea(Deckenputz, Auswahl_Material(4).AecMaterial, False, eMeshDensity.Normal, False)
 
             Dim Fliesenbelag As New Poly2
             Fliesenbelag.AddPoint(Punkt(25))
             Fliesenbelag.AddPoint(Punkt(27))
             Fliesenbelag.AddPoint(Punkt(28))
             Fliesenbelag.AddPoint(Punkt(29))
-            Detail_el.CreateHeatArea(Fliesenbelag, Auswahl_Material(3).AecMaterial, False, eMeshDensity.middle, False)
+            Detail_el.CreateHeatArea(Fliesenbelag, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Normal, False)
 
             ' Only BA 0 and 2 get boundaries here. BA 1 shares the areas and the Temperatures
             ' calculation with BA 0 but gets no boundary or U-value section from this Select.
@@ -185,19 +185,19 @@ Partial Public Class Form_Waermebruecke_bauen
                         RB_1.AddPoint(Punkt(10))
                     ' The outer edge 3-7-9-10 is created as adiabatic, and the RB_Aussen_1 colour,
                     ' text and factor values are passed along with it.
-                    Detail_el.CreateHeatBoundary(BoundaryType.adiabat, RB_1,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Adiabatic, RB_1,
                                                  RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                         Dim RB_2 As New Poly2
                         RB_2.AddPoint(Punkt(1))
                     RB_2.AddPoint(Punkt(24))
-                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_2,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_2,
                                                  RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Dim RB_3 As New Poly2
                     RB_3.AddPoint(Punkt(24))
                     RB_3.AddPoint(Punkt(29))
-                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_3,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_3,
                                                      RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     Dim RB_4 As New Poly2
@@ -205,7 +205,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     RB_4.AddPoint(Punkt(14))
                     RB_4.AddPoint(Punkt(17))
                     RB_4.AddPoint(Punkt(18))
-                    Detail_el.CreateHeatBoundary(BoundaryType.earth, RB_4,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Ground, RB_4,
                                                      RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
                     ' The last argument is 1 for U1 and 0.6 for U2. Each section takes the
@@ -218,19 +218,19 @@ Partial Public Class Form_Waermebruecke_bauen
                     RB_1.AddPoint(Punkt(3))
                     RB_1.AddPoint(Punkt(6))
                     RB_1.AddPoint(Punkt(21))
-                    Detail_el.CreateHeatBoundary(BoundaryType.adiabat, RB_1,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Adiabatic, RB_1,
                                                  RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                     Dim RB_2 As New Poly2
                     RB_2.AddPoint(Punkt(1))
                     RB_2.AddPoint(Punkt(24))
-                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_2,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_2,
                                                  RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Dim RB_3 As New Poly2
                     RB_3.AddPoint(Punkt(24))
                     RB_3.AddPoint(Punkt(29))
-                    Detail_el.CreateHeatBoundary(BoundaryType.inside, RB_3,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Room, RB_3,
                                                      RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
@@ -239,16 +239,16 @@ Partial Public Class Form_Waermebruecke_bauen
                     ' Punkt(23), not the four-point line used for case 0.
                     RB_4.AddPoint(Punkt(22))
                     RB_4.AddPoint(Punkt(23))
-                    Detail_el.CreateHeatBoundary(BoundaryType.earth, RB_4,
+                    Detail_el.CreateHeatBoundary(BoundaryType.Ground, RB_4,
                                                      RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             End Select
             ' For a BA outside 0 to 2, CalculationType keeps whatever value the created view had.
             Select Case BA
                 Case 0, 1
-                    Detail_el.CalculationType = eCalculationType.psiValue
+                    Detail_el.CalculationType = eCalculationType.Temperatures
                 Case 2
-                    Detail_el.CalculationType = eCalculationType.fRSI
+                    Detail_el.CalculationType = eCalculationType.U_Value
             End Select
 
 

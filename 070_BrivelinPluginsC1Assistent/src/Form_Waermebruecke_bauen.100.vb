@@ -58,7 +58,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_2.AddPoint(Punkt(21))
             Umriss_2.AddPoint(Punkt(22))
             Umriss_2.AddPoint(Punkt(23))
-            PsiThermObj.CreateHeatArea(Umriss_2, Material_Holz_1, , PlugIns.PsiTherm.eMeshDensity.middle)
+            PsiThermObj.CreateHeatArea(Umriss_2, Material_Holz_1, , PlugIns.PsiTherm.eMeshDensity.eMDNormal)
 
             Dim Umriss_3 As New CyMath.Geo2D.Poly2
 
@@ -66,7 +66,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_3.AddPoint(Punkt(31))
             Umriss_3.AddPoint(Punkt(32))
             Umriss_3.AddPoint(Punkt(33))
-            PsiThermObj.CreateHeatArea(Umriss_3, Material_Putz, , PlugIns.PsiTherm.eMeshDensity.middle)
+            PsiThermObj.CreateHeatArea(Umriss_3, Material_Putz, , PlugIns.PsiTherm.eMeshDensity.eMDNormal)
 
             Daemmung_einfuegen(PsiThermObj, Punkt(30), Punkt(31), Punkt(33))
 
@@ -87,7 +87,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_5.AddPoint(Punkt(53))
             ' Gipskarton 2 and Holz 2 come from Auswahl_Material_unsichtbar, not from the visible
             ' selectors.
-            PsiThermObj.CreateHeatArea(Umriss_5, Material_Gipskarton_2, , PlugIns.PsiTherm.eMeshDensity.tenuous)
+            PsiThermObj.CreateHeatArea(Umriss_5, Material_Gipskarton_2, , PlugIns.PsiTherm.eMeshDensity.eMDFine)
 
             Daemmung_einfuegen(PsiThermObj, Punkt(50), Punkt(51), Punkt(53))
 
@@ -97,7 +97,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_6.AddPoint(Punkt(62))
             Umriss_6.AddPoint(Punkt(63))
 
-            PsiThermObj.CreateHeatArea(Umriss_6, Material_Holz_2, , PlugIns.PsiTherm.eMeshDensity.tenuous)
+            PsiThermObj.CreateHeatArea(Umriss_6, Material_Holz_2, , PlugIns.PsiTherm.eMeshDensity.eMDFine)
 
             Dim Umriss_7 As New CyMath.Geo2D.Poly2
             Umriss_7.AddPoint(Punkt(70))
@@ -105,7 +105,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_7.AddPoint(Punkt(72))
             Umriss_7.AddPoint(Punkt(73))
 
-            PsiThermObj.CreateHeatArea(Umriss_7, Material_Daemmung_100, , PlugIns.PsiTherm.eMeshDensity.middle)
+            PsiThermObj.CreateHeatArea(Umriss_7, Material_Daemmung_100, , PlugIns.PsiTherm.eMeshDensity.eMDNormal)
 
 
             ' The corner order here is first, fourth, second. The calls for areas 3 and 5 use
@@ -119,7 +119,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_8.AddPoint(Punkt(82))
             Umriss_8.AddPoint(Punkt(83))
 
-            PsiThermObj.CreateHeatArea(Umriss_8, Material_Holz_2, , PlugIns.PsiTherm.eMeshDensity.tenuous)
+            PsiThermObj.CreateHeatArea(Umriss_8, Material_Holz_2, , PlugIns.PsiTherm.eMeshDensity.eMDFine)
 
 
             Dim Umriss_9 As New CyMath.Geo2D.Poly2
@@ -128,7 +128,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_9.AddPoint(Punkt(92))
             Umriss_9.AddPoint(Punkt(93))
 
-            PsiThermObj.CreateHeatArea(Umriss_9, Material_Daemmung_100, , PlugIns.PsiTherm.eMeshDensity.middle)
+            PsiThermObj.CreateHeatArea(Umriss_9, Material_Daemmung_100, , PlugIns.PsiTherm.eMeshDensity.eMDNormal)
 
 
             Daemmung_einfuegen(PsiThermObj, Punkt(90), Punkt(93), Punkt(91))
@@ -139,14 +139,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_10.AddPoint(Punkt(101))
             Umriss_10.AddPoint(Punkt(102))
             Umriss_10.AddPoint(Punkt(103))
-            PsiThermObj.CreateHeatArea(Umriss_10, Material_Daemmung_Sual, , PlugIns.PsiTherm.eMeshDensity.gross)
+            PsiThermObj.CreateHeatArea(Umriss_10, Material_Daemmung_Sual, , PlugIns.PsiTherm.eMeshDensity.eMDCoarse)
 
             Dim Umriss_11 As New CyMath.Geo2D.Poly2
             Umriss_11.AddPoint(Punkt(110))
             Umriss_11.AddPoint(Punkt(111))
             Umriss_11.AddPoint(Punkt(112))
             Umriss_11.AddPoint(Punkt(113))
-            PsiThermObj.CreateHeatArea(Umriss_11, Material_Dachspitze, , PlugIns.PsiTherm.eMeshDensity.gross)
+            PsiThermObj.CreateHeatArea(Umriss_11, Material_Dachspitze, , PlugIns.PsiTherm.eMeshDensity.eMDCoarse)
 
 
             Dim Umriss_12 As New CyMath.Geo2D.Poly2
@@ -154,7 +154,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Umriss_12.AddPoint(Punkt(121))
             Umriss_12.AddPoint(Punkt(122))
             Umriss_12.AddPoint(Punkt(123))
-            PsiThermObj.CreateHeatArea(Umriss_12, Material_Holz_2, , PlugIns.PsiTherm.eMeshDensity.gross)
+            PsiThermObj.CreateHeatArea(Umriss_12, Material_Holz_2, , PlugIns.PsiTherm.eMeshDensity.eMDCoarse)
 
 
             ' The outside boundary is split at Punkt(123) into two edges, so each edge carries its
@@ -162,23 +162,23 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Drempel_umriss_1 As New CyMath.Geo2D.Poly2
             Drempel_umriss_1.AddPoint(Punkt(42))
             Drempel_umriss_1.AddPoint(Punkt(123))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Drempel_umriss_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btGeometry, Drempel_umriss_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Drempel_umriss_2 As New CyMath.Geo2D.Poly2
             Drempel_umriss_2.AddPoint(Punkt(123))
             Drempel_umriss_2.AddPoint(Punkt(90))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Drempel_umriss_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btGeometry, Drempel_umriss_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' The inside edges meet at Punkt(10). Edge 111 to 10 gets RB_Innen_1 and edge 10 to 11
             ' gets RB_Innen_2, both as constant temperature.
             Dim Drempel_umriss_3 As New CyMath.Geo2D.Poly2
             Drempel_umriss_3.AddPoint(Punkt(111))
             Drempel_umriss_3.AddPoint(Punkt(10))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Drempel_umriss_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btConstantTemperature, Drempel_umriss_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             Dim Drempel_umriss_4 As New CyMath.Geo2D.Poly2
             Drempel_umriss_4.AddPoint(Punkt(10))
             Drempel_umriss_4.AddPoint(Punkt(11))
-            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Drempel_umriss_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObj.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.btConstantTemperature, Drempel_umriss_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim U_1_1 As CyMath.Vector2 = Punkt(200)
@@ -192,9 +192,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other value leaves CalculationType as it was after CreatePsiThermView.
             Select Case Berechnungsart
                 Case 0, 1
-                    PsiThermObj.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    PsiThermObj.CalculationType = PlugIns.PsiTherm.eCalculationType.ctAxisymmetric
                 Case 2
-                    PsiThermObj.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    PsiThermObj.CalculationType = PlugIns.PsiTherm.eCalculationType.ct2D
             End Select
 
 

@@ -83,7 +83,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Gang.AddPoint(Punkt(24))
             Gang.AddPoint(Punkt(25))
 
-            PsiT_Detail.CreateHeatArea(Gang, AecMaterial_Daemmung, typ:=eMeshDensity.tenuous)
+            PsiT_Detail.CreateHeatArea(Gang, AecMaterial_Daemmung, typ:=eMeshDensity.verfeinert)
 
             Dim Mauer_Loch_2 As New Poly2
 
@@ -101,7 +101,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Mauer_Loch_3.AddPoint(Punkt(52))
             Mauer_Loch_3.AddPoint(Punkt(53))
 
-            PsiT_Detail.CreateHeatArea(Mauer_Loch_3, AecMaterial_Luft, typ:=eMeshDensity.tenuous)
+            PsiT_Detail.CreateHeatArea(Mauer_Loch_3, AecMaterial_Luft, typ:=eMeshDensity.fein)
 
             ' Daemmung_einfuegen takes three corners of the rectangle just created, so its points
             ' must change together with that rectangle's.
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rahmen_1.AddPoint(Punkt(62))
             Rahmen_1.AddPoint(Punkt(63))
 
-            PsiT_Detail.CreateHeatArea(Rahmen_1, AecMaterial_Rahmen, typ:=eMeshDensity.tenuous)
+            PsiT_Detail.CreateHeatArea(Rahmen_1, AecMaterial_Rahmen, typ:=eMeshDensity.fein)
 
             Dim Rahmen_2 As New Poly2
 
@@ -123,7 +123,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rahmen_2.AddPoint(Punkt(72))
             Rahmen_2.AddPoint(Punkt(73))
 
-            PsiT_Detail.CreateHeatArea(Rahmen_2, AecMaterial_Luftschicht, typ:=eMeshDensity.tenuous)
+            PsiT_Detail.CreateHeatArea(Rahmen_2, AecMaterial_Luftschicht, typ:=eMeshDensity.verfeinert)
 
             Daemmung_einfuegen(PsiT_Detail, Punkt(70), Punkt(73), Punkt(71))
 
@@ -134,7 +134,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rahmen_1_u.AddPoint(Punkt(82))
             Rahmen_1_u.AddPoint(Punkt(83))
 
-            PsiT_Detail.CreateHeatArea(Rahmen_1_u, AecMaterial_Rahmen, typ:=eMeshDensity.tenuous)
+            PsiT_Detail.CreateHeatArea(Rahmen_1_u, AecMaterial_Rahmen, typ:=eMeshDensity.fein)
 
             Dim Rahmen_2_u As New Poly2
 
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rahmen_2_u.AddPoint(Punkt(92))
             Rahmen_2_u.AddPoint(Punkt(93))
 
-            PsiT_Detail.CreateHeatArea(Rahmen_2_u, AecMaterial_Luftschicht, typ:=eMeshDensity.tenuous)
+            PsiT_Detail.CreateHeatArea(Rahmen_2_u, AecMaterial_Luftschicht, typ:=eMeshDensity.verfeinert)
 
             Daemmung_einfuegen(PsiT_Detail, Punkt(90), Punkt(93), Punkt(91))
 
@@ -175,7 +175,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Outer edges use rbMitLambda_W and inner edges use rbMitRsi, each with its own
             ' six-value RB group in this argument order.
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.outside, Rand_aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitLambda_W, Rand_aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Rand_aussen_2 As New Poly2
 
@@ -184,21 +184,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_aussen_2.AddPoint(Punkt(25))
             Rand_aussen_2.AddPoint(Punkt(90))
 
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.outside, Rand_aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitLambda_W, Rand_aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Rand_innen_1 As New Poly2
 
             Rand_innen_1.AddPoint(Punkt(111))
             Rand_innen_1.AddPoint(Punkt(10))
 
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.inside, Rand_innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitRsi, Rand_innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Rand_innen_2 As New Poly2
 
             Rand_innen_2.AddPoint(Punkt(10))
             Rand_innen_2.AddPoint(Punkt(11))
 
-            PsiT_Detail.CreateHeatBoundary(BoundaryType.inside, Rand_innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiT_Detail.CreateHeatBoundary(BoundaryType.rbMitRsi, Rand_innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Punkt_Oben_Links As Vector2
             Dim Punkt_Oben_Rechts As Vector2
@@ -218,9 +218,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
 
                 Case 0, 1
-                    PsiT_Detail.CalculationType = eCalculationType.psiValue
+                    PsiT_Detail.CalculationType = eCalculationType.PunktByRsi
                 Case 2
-                    PsiT_Detail.CalculationType = eCalculationType.fRSI
+                    PsiT_Detail.CalculationType = eCalculationType.PunktByRsiNew
                 ' Any other value leaves CalculationType as it stood after CreatePsiThermView.
                 Case Else
 

@@ -71,7 +71,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA1.AddPoint(Punkt(11))
             HA1.AddPoint(Punkt(12))
             HA1.AddPoint(Punkt(13))
-            DE.CreateHeatArea(HA1, Material(1), False, eMeshDensity.gross, False)
+            DE.CreateHeatArea(HA1, Material(1), False, eMeshDensity.coarse, False)
 
             Dim HA2 As Poly2 = New Poly2
             HA2.AddPoint(Punkt(20))
@@ -80,14 +80,14 @@ Partial Public Class Form_Waermebruecke_bauen
             HA2.AddPoint(Punkt(23))
             HA2.AddPoint(Punkt(24))
             HA2.AddPoint(Punkt(25))
-            DE.CreateHeatArea(HA2, Material(2), False, eMeshDensity.middle, False)
+            DE.CreateHeatArea(HA2, Material(2), False, eMeshDensity.standard, False)
 
             Dim HA3 As Poly2 = New Poly2
             HA3.AddPoint(Punkt(30))
             HA3.AddPoint(Punkt(31))
             HA3.AddPoint(Punkt(32))
             HA3.AddPoint(Punkt(33))
-            DE.CreateHeatArea(HA3, Material(3), False, eMeshDensity.middle, False)
+            DE.CreateHeatArea(HA3, Material(3), False, eMeshDensity.medium, False)
 
             Daemmung_einfuegen(DE, Punkt(30), Punkt(31), Punkt(33))
 
@@ -96,7 +96,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA4.AddPoint(Punkt(41))
             HA4.AddPoint(Punkt(42))
             HA4.AddPoint(Punkt(43))
-            DE.CreateHeatArea(HA4, Material(4), False, eMeshDensity.gross, False)
+            DE.CreateHeatArea(HA4, Material(4), False, eMeshDensity.coarse, False)
 
             Dim HA5 As Poly2 = New Poly2
             HA5.AddPoint(Punkt(50))
@@ -105,7 +105,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HA5.AddPoint(Punkt(53))
             ' This area and the ones built from Punkt(60) and Punkt(80) take their material from
             ' the hidden selectors rather than from the user's choice.
-            DE.CreateHeatArea(HA5, Material(11), False, eMeshDensity.middle, False)
+            DE.CreateHeatArea(HA5, Material(11), False, eMeshDensity.medium, False)
 
             Daemmung_einfuegen(DE, Punkt(50), Punkt(51), Punkt(53))
 
@@ -114,14 +114,14 @@ Partial Public Class Form_Waermebruecke_bauen
             HA6.AddPoint(Punkt(61))
             HA6.AddPoint(Punkt(62))
             HA6.AddPoint(Punkt(63))
-            DE.CreateHeatArea(HA6, Material(10), False, eMeshDensity.middle, False)
+            DE.CreateHeatArea(HA6, Material(10), False, eMeshDensity.medium, False)
 
             Dim HA7 As Poly2 = New Poly2
             HA7.AddPoint(Punkt(70))
             HA7.AddPoint(Punkt(71))
             HA7.AddPoint(Punkt(72))
             HA7.AddPoint(Punkt(73))
-            DE.CreateHeatArea(HA7, Material(7), False, eMeshDensity.middle, False)
+            DE.CreateHeatArea(HA7, Material(7), False, eMeshDensity.standard, False)
 
             Daemmung_einfuegen(DE, Punkt(70), Punkt(73), Punkt(71))
 
@@ -130,14 +130,14 @@ Partial Public Class Form_Waermebruecke_bauen
             HA8.AddPoint(Punkt(81))
             HA8.AddPoint(Punkt(82))
             HA8.AddPoint(Punkt(83))
-            DE.CreateHeatArea(HA8, Material(10), False, eMeshDensity.middle, False)
+            DE.CreateHeatArea(HA8, Material(10), False, eMeshDensity.medium, False)
 
             Dim HA9 As Poly2 = New Poly2
             HA9.AddPoint(Punkt(90))
             HA9.AddPoint(Punkt(91))
             HA9.AddPoint(Punkt(92))
             HA9.AddPoint(Punkt(93))
-            DE.CreateHeatArea(HA9, Material(7), False, eMeshDensity.middle, False)
+            DE.CreateHeatArea(HA9, Material(7), False, eMeshDensity.standard, False)
 
             Daemmung_einfuegen(DE, Punkt(90), Punkt(93), Punkt(91))
 
@@ -146,14 +146,14 @@ Partial Public Class Form_Waermebruecke_bauen
             HA10.AddPoint(Punkt(101))
             HA10.AddPoint(Punkt(102))
             HA10.AddPoint(Punkt(103))
-            DE.CreateHeatArea(HA10, Material(6), False, eMeshDensity.gross, False)
+            DE.CreateHeatArea(HA10, Material(6), False, eMeshDensity.coarse, False)
 
             Dim HA11 As Poly2 = New Poly2
             HA11.AddPoint(Punkt(110))
             HA11.AddPoint(Punkt(111))
             HA11.AddPoint(Punkt(112))
             HA11.AddPoint(Punkt(113))
-            DE.CreateHeatArea(HA11, Material(5), False, eMeshDensity.gross, False)
+            DE.CreateHeatArea(HA11, Material(5), False, eMeshDensity.coarse, False)
 
             'Randbedingungen
 
@@ -162,24 +162,24 @@ Partial Public Class Form_Waermebruecke_bauen
             RB10.AddPoint(Punkt(43))
             ' Outer edges are air-gap boundaries and inner edges constant ones, each with its own
             ' colour, text and Psi and f values.
-            DE.CreateHeatBoundary(BoundaryType.outside, RB10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.AirGap, RB10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB11 As Poly2 = New Poly2
             RB11.AddPoint(Punkt(43))
             RB11.AddPoint(Punkt(24))
             RB11.AddPoint(Punkt(25))
             RB11.AddPoint(Punkt(90))
-            DE.CreateHeatBoundary(BoundaryType.outside, RB11, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.AirGap, RB11, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim RB12 As Poly2 = New Poly2
             RB12.AddPoint(Punkt(111))
             RB12.AddPoint(Punkt(10))
-            DE.CreateHeatBoundary(BoundaryType.inside, RB12, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.Constant, RB12, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim RB13 As Poly2 = New Poly2
             RB13.AddPoint(Punkt(10))
             RB13.AddPoint(Punkt(11))
-            DE.CreateHeatBoundary(BoundaryType.inside, RB13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DE.CreateHeatBoundary(BoundaryType.Constant, RB13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim UWert1 As Vector2
             UWert1 = Punkt(200)
@@ -196,10 +196,10 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart einfügen
             Select Case Berechnungsart
                 Case 0, 1 'Temperaturverteilung
-                    DE.CalculationType = eCalculationType.psiValue
+                    DE.CalculationType = eCalculationType.Temperature
                 Case 2 ' Fraktor fRsi
 
-                    DE.CalculationType = eCalculationType.fRSI
+                    DE.CalculationType = eCalculationType.fractor
 
             End Select
 

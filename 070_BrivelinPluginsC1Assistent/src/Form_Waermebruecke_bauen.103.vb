@@ -67,7 +67,7 @@ Partial Public Class Form_Waermebruecke_bauen
             '-------------------------------------------------------------------------
             'Füllung (Flächen 1 und Innere Randbedingung)
             '-------------------------------------------------------------------------
-            Detail.CreateHeatArea(Poly_1, Material_1, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Poly_1, Material_1, False, eMeshDensity.Normal, False)
 
             '-------------------------------------------------------------------------
             'Daemmung (Flaeche 2)
@@ -80,7 +80,7 @@ Partial Public Class Form_Waermebruecke_bauen
             '-------------------------------------------------------------------------
             'Füllung (Flaechen 2)
             '-------------------------------------------------------------------------
-            Detail.CreateHeatArea(Poly_2, Material_2, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Poly_2, Material_2, False, eMeshDensity.Low, False)
             Call Daemmung_einfuegen(Detail, Punkt(1), Punkt(2), Punkt(5))
 
             '-------------------------------------------------------------------------
@@ -94,7 +94,7 @@ Partial Public Class Form_Waermebruecke_bauen
             '-------------------------------------------------------------------------
             'Füllung (Flaechen 3 )
             '-------------------------------------------------------------------------
-            Detail.CreateHeatArea(Poly_3, Material_3, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Poly_3, Material_3, False, eMeshDensity.Normal, False)
             Call Daemmung_einfuegen(Detail, Punkt(8), Punkt(4), Punkt(10))
             Call Daemmung_einfuegen(Detail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_4.AddPoint(Punkt(101))
             Poly_4.AddPoint(Punkt(102))
             Poly_4.AddPoint(Punkt(103))
-            Detail.CreateHeatArea(Poly_4, Material_5, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Poly_4, Material_5, False, eMeshDensity.High, False)
 
             '-------------------------------------------------------------------------
             'Dachaufbau 2
@@ -116,7 +116,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_5.AddPoint(Punkt(21))
             Poly_5.AddPoint(Punkt(22))
             Poly_5.AddPoint(Punkt(23))
-            Detail.CreateHeatArea(Poly_5, Material_7, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Poly_5, Material_7, False, eMeshDensity.High, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 1
@@ -126,7 +126,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_6.AddPoint(Punkt(41))
             Poly_6.AddPoint(Punkt(42))
             Poly_6.AddPoint(Punkt(43))
-            Detail.CreateHeatArea(Poly_6, Material_7, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Poly_6, Material_7, False, eMeshDensity.Normal, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 2
@@ -136,7 +136,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_7.AddPoint(Punkt(31))
             Poly_7.AddPoint(Punkt(32))
             Poly_7.AddPoint(Punkt(33))
-            Detail.CreateHeatArea(Poly_7, Material_8, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Poly_7, Material_8, False, eMeshDensity.Low, False)
 
             '-------------------------------------------------------------------------
             'Dachaufbau 3
@@ -146,7 +146,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_8.AddPoint(Punkt(51))
             Poly_8.AddPoint(Punkt(52))
             Poly_8.AddPoint(Punkt(53))
-            Detail.CreateHeatArea(Poly_8, Material_3, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Poly_8, Material_3, False, eMeshDensity.Normal, False)
 
             Call Daemmung_einfuegen(Detail, Punkt(50), Punkt(53), Punkt(51))
 
@@ -160,7 +160,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_9.AddPoint(Punkt(63))
             Poly_9.AddPoint(Punkt(64))
             Poly_9.AddPoint(Punkt(65))
-            Detail.CreateHeatArea(Poly_9, Material_6, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Poly_9, Material_6, False, eMeshDensity.Low, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 3
@@ -170,7 +170,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_10.AddPoint(Punkt(81))
             Poly_10.AddPoint(Punkt(82))
             Poly_10.AddPoint(Punkt(83))
-            Detail.CreateHeatArea(Poly_10, Material_9, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Poly_10, Material_9, False, eMeshDensity.High, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 4
@@ -180,7 +180,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_11.AddPoint(Punkt(71))
             Poly_11.AddPoint(Punkt(72))
             Poly_11.AddPoint(Punkt(73))
-            Detail.CreateHeatArea(Poly_11, Material_unsichtbar_1, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Poly_11, Material_unsichtbar_1, False, eMeshDensity.Normal, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 5
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_12.AddPoint(Punkt(93))
             Poly_12.AddPoint(Punkt(94))
             Poly_12.AddPoint(Punkt(95))
-            Detail.CreateHeatArea(Poly_12, Material_10, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Poly_12, Material_10, False, eMeshDensity.High, False)
 
             ' This call passes four points, where the other insulation calls pass three.
             Call Daemmung_einfuegen(Detail, Punkt(95), Punkt(90), Punkt(91), Punkt(92))
@@ -205,7 +205,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_20.AddPoint(Punkt(111))
             Poly_20.AddPoint(Punkt(112))
             Poly_20.AddPoint(Punkt(113))
-            Detail.CreateHeatArea(Poly_20, Material_3, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Poly_20, Material_3, False, eMeshDensity.Normal, False)
 
             Call Daemmung_einfuegen(Detail, Punkt(110), Punkt(113), Punkt(111))
 
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_21.AddPoint(Punkt(121))
             Poly_21.AddPoint(Punkt(122))
             Poly_21.AddPoint(Punkt(123))
-            Detail.CreateHeatArea(Poly_21, Material_7, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Poly_21, Material_7, False, eMeshDensity.Normal, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 30
@@ -227,7 +227,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_22.AddPoint(Punkt(131))
             Poly_22.AddPoint(Punkt(132))
             Poly_22.AddPoint(Punkt(133))
-            Detail.CreateHeatArea(Poly_22, Material_8, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Poly_22, Material_8, False, eMeshDensity.Low, False)
 
             '-------------------------------------------------------------------------
             'Dachaufbau 50
@@ -237,7 +237,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_50.AddPoint(Punkt(151))
             Poly_50.AddPoint(Punkt(152))
             Poly_50.AddPoint(Punkt(153))
-            Detail.CreateHeatArea(Poly_50, Material_6, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Poly_50, Material_6, False, eMeshDensity.Low, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 60
@@ -247,7 +247,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_60.AddPoint(Punkt(161))
             Poly_60.AddPoint(Punkt(162))
             Poly_60.AddPoint(Punkt(163))
-            Detail.CreateHeatArea(Poly_60, Material_7, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Poly_60, Material_7, False, eMeshDensity.High, False)
 
             '-------------------------------------------------------------------------
             'Wandaufbau 70
@@ -257,7 +257,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_70.AddPoint(Punkt(171))
             Poly_70.AddPoint(Punkt(172))
             Poly_70.AddPoint(Punkt(173))
-            Detail.CreateHeatArea(Poly_70, Material_8, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Poly_70, Material_8, False, eMeshDensity.Low, False)
 
             '-------------------------------------------------------------------------
             'Außere Randbedingung
@@ -267,7 +267,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' from 171 through 32 to 91.
             Poly_RB_AUSSEN_1.AddPoint(Punkt(171))
             Poly_RB_AUSSEN_1.AddPoint(Punkt(32))
-            Detail.CreateHeatBoundary(BoundaryType.earth, Poly_RB_AUSSEN_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.AussenErdreich, Poly_RB_AUSSEN_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             '-------------------------------------------------------------------------
             'Außere Randbedingung
@@ -277,7 +277,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_RB_AUSSEN_2.AddPoint(Punkt(93))
             Poly_RB_AUSSEN_2.AddPoint(Punkt(92))
             Poly_RB_AUSSEN_2.AddPoint(Punkt(91))
-            Detail.CreateHeatBoundary(BoundaryType.earth, Poly_RB_AUSSEN_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.AussenErdreich, Poly_RB_AUSSEN_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             '-------------------------------------------------------------------------
@@ -288,7 +288,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_RB_Innen_1.AddPoint(Punkt(1))
             Poly_RB_Innen_1.AddPoint(Punkt(65))
             Poly_RB_Innen_1.AddPoint(Punkt(64))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Poly_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Innen, Poly_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             '-------------------------------------------------------------------------
             'Innere Randbedingung unterer Bereich
@@ -296,7 +296,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Poly_RB_Innen_2 As New Poly2
             Poly_RB_Innen_2.AddPoint(Punkt(1))
             Poly_RB_Innen_2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Innen, Poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '-------------------------------------------------------------------------
             'Innere Randbedingung unterer Bereich
@@ -307,7 +307,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_RB_Innen_50.AddPoint(Punkt(150))
             Poly_RB_Innen_50.AddPoint(Punkt(153))
             Poly_RB_Innen_50.AddPoint(Punkt(103))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Poly_RB_Innen_50, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Innen, Poly_RB_Innen_50, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             '-------------------------------------------------------------------------
@@ -320,10 +320,10 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
                 Case 0, 1
                     'Psi Wert Berechnen
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.Psi
                 Case 2
                     'Psi / Tau Berechnen
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.PsiAndTau
             End Select
 
             ' Only calculation types 0 and 1 get the effective-length dimension chains. Type 2

@@ -74,7 +74,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heatarea1.AddPoint(Punkt(9))
             Heatarea1.AddPoint(Punkt(3))
 
-            Detail_Neu.CreateHeatArea(Heatarea1, Material_Putz, False, eMeshDensity.middle, False)
+            Detail_Neu.CreateHeatArea(Heatarea1, Material_Putz, False, eMeshDensity.Medium, False)
 
             Dim ebene_1 As New Poly2
 
@@ -83,7 +83,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ebene_1.AddPoint(Punkt(8))
             ebene_1.AddPoint(Punkt(5))
 
-            Detail_Neu.CreateHeatArea(ebene_1, Material_Mauerwerk_1, False, eMeshDensity.middle, False)
+            Detail_Neu.CreateHeatArea(ebene_1, Material_Mauerwerk_1, False, eMeshDensity.Normal, False)
 
             Daemmung_einfuegen(Detail_Neu, Punkt(1), Punkt(2), Punkt(5))
 
@@ -94,7 +94,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ebene_2.AddPoint(Punkt(4))
             ebene_2.AddPoint(Punkt(9))
 
-            Detail_Neu.CreateHeatArea(ebene_2, Material_Mauerwerk_2, False, eMeshDensity.middle, False)
+            Detail_Neu.CreateHeatArea(ebene_2, Material_Mauerwerk_2, False, eMeshDensity.Medium, False)
 
             Daemmung_einfuegen(Detail_Neu, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(Detail_Neu, Punkt(7), Punkt(10), Punkt(9))
@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Betonstuerz_poly2.AddPoint(Punkt(102))
             Betonstuerz_poly2.AddPoint(Punkt(103))
 
-            Detail_Neu.CreateHeatArea(Betonstuerz_poly2, Material_Betonstuerz, False, eMeshDensity.tenuous, False)
+            Detail_Neu.CreateHeatArea(Betonstuerz_poly2, Material_Betonstuerz, False, eMeshDensity.Fine, False)
 
             Dim Bodenplatte_poly2 As New Poly2
 
@@ -115,7 +115,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bodenplatte_poly2.AddPoint(Punkt(22))
             Bodenplatte_poly2.AddPoint(Punkt(23))
 
-            Detail_Neu.CreateHeatArea(Bodenplatte_poly2, Material_Dach_1, False, eMeshDensity.tenuous, False)
+            Detail_Neu.CreateHeatArea(Bodenplatte_poly2, Material_Dach_1, False, eMeshDensity.Fine, False)
 
             Dim Wand_nicht_beheizt As New Poly2
 
@@ -124,7 +124,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Wand_nicht_beheizt.AddPoint(Punkt(142))
             Wand_nicht_beheizt.AddPoint(Punkt(143))
 
-            Detail_Neu.CreateHeatArea(Wand_nicht_beheizt, Material_Dach_2, False, eMeshDensity.tenuous, False)
+            Detail_Neu.CreateHeatArea(Wand_nicht_beheizt, Material_Dach_2, False, eMeshDensity.Fine, False)
 
             Daemmung_einfuegen(Detail_Neu, Punkt(141), Punkt(142), Punkt(140), Punkt(143))
 
@@ -135,7 +135,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ortbruststein_poly2.AddPoint(Punkt(182))
             Ortbruststein_poly2.AddPoint(Punkt(183))
 
-            Detail_Neu.CreateHeatArea(Ortbruststein_poly2, Material_Stahl, False, eMeshDensity.middle, False)
+            Detail_Neu.CreateHeatArea(Ortbruststein_poly2, Material_Stahl, False, eMeshDensity.Normal, False)
 
             Dim Trassenbretter_und_Attika As New Poly2
 
@@ -146,7 +146,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Trassenbretter_und_Attika.AddPoint(Punkt(64))
             Trassenbretter_und_Attika.AddPoint(Punkt(65))
 
-            Detail_Neu.CreateHeatArea(Trassenbretter_und_Attika, Material_Bodenplatte, False, eMeshDensity.middle, False)
+            Detail_Neu.CreateHeatArea(Trassenbretter_und_Attika, Material_Bodenplatte, False, eMeshDensity.Normal, False)
 
             Dim Wolfensparren As New Poly2
 
@@ -155,7 +155,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Wolfensparren.AddPoint(Punkt(82))
             Wolfensparren.AddPoint(Punkt(83))
 
-            Detail_Neu.CreateHeatArea(Wolfensparren, Material_Holz, False, eMeshDensity.tenuous, False)
+            Detail_Neu.CreateHeatArea(Wolfensparren, Material_Holz, False, eMeshDensity.Fine, False)
 
             Dim Kies As New Poly2
 
@@ -164,7 +164,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kies.AddPoint(Punkt(72))
             Kies.AddPoint(Punkt(73))
 
-            Detail_Neu.CreateHeatArea(Kies, Material_Pappe, False, eMeshDensity.middle, False)
+            Detail_Neu.CreateHeatArea(Kies, Material_Pappe, False, eMeshDensity.Medium, False)
 
             Dim Dachaufbau As New Poly2
 
@@ -173,7 +173,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dachaufbau.AddPoint(Punkt(92))
             Dachaufbau.AddPoint(Punkt(93))
 
-            Detail_Neu.CreateHeatArea(Dachaufbau, Material_Attika, False, eMeshDensity.tenuous, False)
+            Detail_Neu.CreateHeatArea(Dachaufbau, Material_Attika, False, eMeshDensity.Fine, False)
 
             Daemmung_einfuegen(Detail_Neu, Punkt(90), Punkt(91), Punkt(93), Punkt(92))
 
@@ -185,7 +185,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Wand_nicht_beheizt_ebene_1.AddPoint(Punkt(152))
             Wand_nicht_beheizt_ebene_1.AddPoint(Punkt(153))
 
-            Detail_Neu.CreateHeatArea(Wand_nicht_beheizt_ebene_1, Material_Bodenplatte, False, eMeshDensity.middle, False)
+            Detail_Neu.CreateHeatArea(Wand_nicht_beheizt_ebene_1, Material_Bodenplatte, False, eMeshDensity.Normal, False)
 
             Dim Wand_nicht_beheizt_ebene_2 As New Poly2
 
@@ -194,7 +194,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Wand_nicht_beheizt_ebene_2.AddPoint(Punkt(162))
             Wand_nicht_beheizt_ebene_2.AddPoint(Punkt(163))
 
-            Detail_Neu.CreateHeatArea(Wand_nicht_beheizt_ebene_2, Material_Dach_1, False, eMeshDensity.tenuous, False)
+            Detail_Neu.CreateHeatArea(Wand_nicht_beheizt_ebene_2, Material_Dach_1, False, eMeshDensity.Fine, False)
 
             '---------------------------------------------------------------------
             '---------------------------------------------------------------------
@@ -209,14 +209,14 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Boundaries are open polylines along surfaces. The second external line starts at
             ' Punkt(183), where the first one ends, so the external surface is continuous.
-            Detail_Neu.CreateHeatBoundary(BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.eExternalSurface, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Aussen_2 As New Poly2
 
             Aussen_2.AddPoint(Punkt(183))
             Aussen_2.AddPoint(Punkt(92))
 
-            Detail_Neu.CreateHeatBoundary(BoundaryType.outside, Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.eExternalSurface, Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             Dim Innen_1 As New Poly2
@@ -225,14 +225,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen_1.AddPoint(Punkt(65))
             Innen_1.AddPoint(Punkt(64))
 
-            Detail_Neu.CreateHeatBoundary(BoundaryType.inside, Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.eInternalSurface, Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Innen_2 As New Poly2
 
             Innen_2.AddPoint(Punkt(1))
             Innen_2.AddPoint(Punkt(3))
 
-            Detail_Neu.CreateHeatBoundary(BoundaryType.inside, Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.eInternalSurface, Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen_3 As New Poly2
 
@@ -241,7 +241,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen_3.AddPoint(Punkt(103))
 
             ' The third internal surface reuses the settings of the second one.
-            Detail_Neu.CreateHeatBoundary(BoundaryType.inside, Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail_Neu.CreateHeatBoundary(BoundaryType.eInternalSurface, Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '---------------------------------------------------------------------
             '---------------------------------------------------------------------
@@ -264,9 +264,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Art_Temp
 
                 Case 0, 1
-                    Detail_Neu.CalculationType = eCalculationType.psiValue
+                    Detail_Neu.CalculationType = eCalculationType.PsiAndSuspendUor
                 Case 2
-                    Detail_Neu.CalculationType = eCalculationType.fRSI
+                    Detail_Neu.CalculationType = eCalculationType.PsiAndUor
 
             End Select
 

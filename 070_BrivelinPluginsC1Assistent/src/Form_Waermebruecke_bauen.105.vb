@@ -39,28 +39,28 @@ Partial Public Class Form_Waermebruecke_bauen
 
             '---------------------------------------------------------------------
 
-            Dim m1 As New Torvolio.CyMath.Geo2D.Poly2 : m1.AddPoint(Punkt(0)) : m1.AddPoint(Punkt(1)) : m1.AddPoint(Punkt(2)) : m1.AddPoint(Punkt(3)) : m1.AddPoint(Punkt(4)) : m1.AddPoint(Punkt(5)) : psiv.CreateHeatArea(m1, Material_aussen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle)
-            Dim m2 As New Torvolio.CyMath.Geo2D.Poly2 : m2.AddPoint(Punkt(10)) : m2.AddPoint(Punkt(11)) : m2.AddPoint(Punkt(12)) : m2.AddPoint(Punkt(13)) : psiv.CreateHeatArea(m2, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous)
-            Dim m3 As New Torvolio.CyMath.Geo2D.Poly2 : m3.AddPoint(Punkt(30)) : m3.AddPoint(Punkt(31)) : m3.AddPoint(Punkt(32)) : m3.AddPoint(Punkt(33)) : psiv.CreateHeatArea(m3, Material_Daemmung_3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle)
-            Dim m4 As New Torvolio.CyMath.Geo2D.Poly2 : m4.AddPoint(Punkt(50)) : m4.AddPoint(Punkt(51)) : m4.AddPoint(Punkt(52)) : m4.AddPoint(Punkt(53)) : psiv.CreateHeatArea(m4, Material_Daemmung_4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous)
-            Dim m5 As New Torvolio.CyMath.Geo2D.Poly2 : m5.AddPoint(Punkt(60)) : m5.AddPoint(Punkt(61)) : m5.AddPoint(Punkt(62)) : m5.AddPoint(Punkt(63)) : psiv.CreateHeatArea(m5, Material_innen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross)
-            Dim m6 As New Torvolio.CyMath.Geo2D.Poly2 : m6.AddPoint(Punkt(110)) : m6.AddPoint(Punkt(111)) : m6.AddPoint(Punkt(112)) : m6.AddPoint(Punkt(113)) : psiv.CreateHeatArea(m6, Material_unsichtbar_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross) : Daemmung_einfuegen(psiv, Punkt(110), Punkt(113), Punkt(111))
+            Dim m1 As New Torvolio.CyMath.Geo2D.Poly2 : m1.AddPoint(Punkt(0)) : m1.AddPoint(Punkt(1)) : m1.AddPoint(Punkt(2)) : m1.AddPoint(Punkt(3)) : m1.AddPoint(Punkt(4)) : m1.AddPoint(Punkt(5)) : psiv.CreateHeatArea(m1, Material_aussen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Normal)
+            Dim m2 As New Torvolio.CyMath.Geo2D.Poly2 : m2.AddPoint(Punkt(10)) : m2.AddPoint(Punkt(11)) : m2.AddPoint(Punkt(12)) : m2.AddPoint(Punkt(13)) : psiv.CreateHeatArea(m2, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense)
+            Dim m3 As New Torvolio.CyMath.Geo2D.Poly2 : m3.AddPoint(Punkt(30)) : m3.AddPoint(Punkt(31)) : m3.AddPoint(Punkt(32)) : m3.AddPoint(Punkt(33)) : psiv.CreateHeatArea(m3, Material_Daemmung_3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Normal)
+            Dim m4 As New Torvolio.CyMath.Geo2D.Poly2 : m4.AddPoint(Punkt(50)) : m4.AddPoint(Punkt(51)) : m4.AddPoint(Punkt(52)) : m4.AddPoint(Punkt(53)) : psiv.CreateHeatArea(m4, Material_Daemmung_4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense)
+            Dim m5 As New Torvolio.CyMath.Geo2D.Poly2 : m5.AddPoint(Punkt(60)) : m5.AddPoint(Punkt(61)) : m5.AddPoint(Punkt(62)) : m5.AddPoint(Punkt(63)) : psiv.CreateHeatArea(m5, Material_innen, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
+            Dim m6 As New Torvolio.CyMath.Geo2D.Poly2 : m6.AddPoint(Punkt(110)) : m6.AddPoint(Punkt(111)) : m6.AddPoint(Punkt(112)) : m6.AddPoint(Punkt(113)) : psiv.CreateHeatArea(m6, Material_unsichtbar_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse) : Daemmung_einfuegen(psiv, Punkt(110), Punkt(113), Punkt(111))
 
-            Dim a1 As New Torvolio.CyMath.Geo2D.Poly2 : a1.AddPoint(Punkt(120)) : a1.AddPoint(Punkt(121)) : a1.AddPoint(Punkt(122)) : a1.AddPoint(Punkt(123)) : psiv.CreateHeatArea(a1, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross)
-            Dim a2 As New Torvolio.CyMath.Geo2D.Poly2 : a2.AddPoint(Punkt(70)) : a2.AddPoint(Punkt(71)) : a2.AddPoint(Punkt(72)) : a2.AddPoint(Punkt(73)) : psiv.CreateHeatArea(a2, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous) : Daemmung_einfuegen(psiv, Punkt(71), Punkt(70), Punkt(72))
-            Dim a3 As New Torvolio.CyMath.Geo2D.Poly2 : a3.AddPoint(Punkt(80)) : a3.AddPoint(Punkt(81)) : a3.AddPoint(Punkt(82)) : a3.AddPoint(Punkt(83)) : psiv.CreateHeatArea(a3, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous) : Daemmung_einfuegen(psiv, Punkt(81), Punkt(80), Punkt(82))
-            Dim a4 As New Torvolio.CyMath.Geo2D.Poly2 : a4.AddPoint(Punkt(90)) : a4.AddPoint(Punkt(91)) : a4.AddPoint(Punkt(92)) : a4.AddPoint(Punkt(93)) : psiv.CreateHeatArea(a4, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross)
-            Dim a5 As New Torvolio.CyMath.Geo2D.Poly2 : a5.AddPoint(Punkt(100)) : a5.AddPoint(Punkt(101)) : a5.AddPoint(Punkt(102)) : a5.AddPoint(Punkt(103)) : psiv.CreateHeatArea(a5, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross)
+            Dim a1 As New Torvolio.CyMath.Geo2D.Poly2 : a1.AddPoint(Punkt(120)) : a1.AddPoint(Punkt(121)) : a1.AddPoint(Punkt(122)) : a1.AddPoint(Punkt(123)) : psiv.CreateHeatArea(a1, Material_Daemmung_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
+            Dim a2 As New Torvolio.CyMath.Geo2D.Poly2 : a2.AddPoint(Punkt(70)) : a2.AddPoint(Punkt(71)) : a2.AddPoint(Punkt(72)) : a2.AddPoint(Punkt(73)) : psiv.CreateHeatArea(a2, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense) : Daemmung_einfuegen(psiv, Punkt(71), Punkt(70), Punkt(72))
+            Dim a3 As New Torvolio.CyMath.Geo2D.Poly2 : a3.AddPoint(Punkt(80)) : a3.AddPoint(Punkt(81)) : a3.AddPoint(Punkt(82)) : a3.AddPoint(Punkt(83)) : psiv.CreateHeatArea(a3, Material_Daemmung_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Dense) : Daemmung_einfuegen(psiv, Punkt(81), Punkt(80), Punkt(82))
+            Dim a4 As New Torvolio.CyMath.Geo2D.Poly2 : a4.AddPoint(Punkt(90)) : a4.AddPoint(Punkt(91)) : a4.AddPoint(Punkt(92)) : a4.AddPoint(Punkt(93)) : psiv.CreateHeatArea(a4, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
+            Dim a5 As New Torvolio.CyMath.Geo2D.Poly2 : a5.AddPoint(Punkt(100)) : a5.AddPoint(Punkt(101)) : a5.AddPoint(Punkt(102)) : a5.AddPoint(Punkt(103)) : psiv.CreateHeatArea(a5, Material_unsichtbar_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Coarse)
 
             '---------------------------------------------------------------------
 
-            Dim l1 As New Torvolio.CyMath.Geo2D.Poly2 : l1.AddPoint(Punkt(32)) : l1.AddPoint(Punkt(31)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, l1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
-            Dim l2 As New Torvolio.CyMath.Geo2D.Poly2 : l2.AddPoint(Punkt(31)) : l2.AddPoint(Punkt(73)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, l2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Dim l1 As New Torvolio.CyMath.Geo2D.Poly2 : l1.AddPoint(Punkt(32)) : l1.AddPoint(Punkt(31)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Dim l2 As New Torvolio.CyMath.Geo2D.Poly2 : l2.AddPoint(Punkt(31)) : l2.AddPoint(Punkt(73)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Outdoor, l2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' Both indoor boundaries start at the inner corner Punkt(0). One runs along the
             ' ceiling underside and the other down the wall face.
-            Dim l3 As New Torvolio.CyMath.Geo2D.Poly2 : l3.AddPoint(Punkt(0)) : l3.AddPoint(Punkt(1)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, l3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
-            Dim l4 As New Torvolio.CyMath.Geo2D.Poly2 : l4.AddPoint(Punkt(0)) : l4.AddPoint(Punkt(5)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, l4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Dim l3 As New Torvolio.CyMath.Geo2D.Poly2 : l3.AddPoint(Punkt(0)) : l3.AddPoint(Punkt(1)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Dim l4 As New Torvolio.CyMath.Geo2D.Poly2 : l4.AddPoint(Punkt(0)) : l4.AddPoint(Punkt(5)) : psiv.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Indoor, l4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '---------------------------------------------------------------------
 
@@ -77,8 +77,8 @@ Partial Public Class Form_Waermebruecke_bauen
             '---------------------------------------------------------------------
 
             Select Case Berechnungsart
-                Case 0, 1 : psiv.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.psiValue
-                Case 2 : psiv.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.fRSI
+                Case 0, 1 : psiv.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.Psi_f_U
+                Case 2 : psiv.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.U
             End Select
 
             '---------------------------------------------------------------------

@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_3.AddPoint(Punkt(12))
             Bereich_3.AddPoint(Punkt(13))
 
-            Detail.CreateHeatArea(Bereich_3, Material_3, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_3, Material_3, , eMeshDensity.MeshDensityCoarse)
 
 
             Dim Bereich_5 As New Poly2
@@ -100,7 +100,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_5.AddPoint(Punkt(22))
             Bereich_5.AddPoint(Punkt(23))
 
-            Detail.CreateHeatArea(Bereich_5, Material_5, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_5, Material_5, , eMeshDensity.MeshDensityCoarse)
 
             Daemmung_einfuegen(Detail, Punkt(23), Punkt(20), Punkt(22))
 
@@ -122,7 +122,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_9.AddPoint(Punkt(52))
             Bereich_9.AddPoint(Punkt(53))
 
-            Detail.CreateHeatArea(Bereich_9, Material_9, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_9, Material_9, , eMeshDensity.MeshDensityCoarse)
 
 
             Dim Bereich_11 As New Poly2
@@ -132,7 +132,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_11.AddPoint(Punkt(62))
             Bereich_11.AddPoint(Punkt(63))
 
-            Detail.CreateHeatArea(Bereich_11, Material_Luft, , eMeshDensity.middle)
+            Detail.CreateHeatArea(Bereich_11, Material_Luft, , eMeshDensity.MeshDensityMedium)
 
 
             Dim Bereich_11A As New Poly2
@@ -142,7 +142,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_11A.AddPoint(Punkt(72))
             Bereich_11A.AddPoint(Punkt(73))
 
-            Detail.CreateHeatArea(Bereich_11A, Material_11, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_11A, Material_11, , eMeshDensity.MeshDensityCoarse)
 
             Daemmung_einfuegen(Detail, Punkt(71), Punkt(70), Punkt(72))
 
@@ -154,7 +154,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_11B.AddPoint(Punkt(82))
             Bereich_11B.AddPoint(Punkt(83))
 
-            Detail.CreateHeatArea(Bereich_11B, Material_11, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_11B, Material_11, , eMeshDensity.MeshDensityCoarse)
 
             Daemmung_einfuegen(Detail, Punkt(81), Punkt(80), Punkt(82))
 
@@ -167,7 +167,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_13.AddPoint(Punkt(92))
             Bereich_13.AddPoint(Punkt(93))
 
-            Detail.CreateHeatArea(Bereich_13, Material_unsichtbar, , eMeshDensity.middle)
+            Detail.CreateHeatArea(Bereich_13, Material_unsichtbar, , eMeshDensity.MeshDensityMedium)
 
 
             Dim Bereich_13A As New Poly2
@@ -177,30 +177,30 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_13A.AddPoint(Punkt(102))
             Bereich_13A.AddPoint(Punkt(103))
 
-            Detail.CreateHeatArea(Bereich_13A, Material_unsichtbar, , eMeshDensity.middle)
+            Detail.CreateHeatArea(Bereich_13A, Material_unsichtbar, , eMeshDensity.MeshDensityMedium)
 
             Dim aa = New Poly2
             aa.AddPoint(Punkt(32))
             aa.AddPoint(Punkt(31))
             ' The outer boundaries cover edge 32-31 and edge 31-73 with separate conditions. Inner
             ' boundaries follow on edges 0-1 and 0-5.
-            Detail.CreateHeatBoundary(BoundaryType.outside, aa, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.ExternalSurfaceReferencedToExternalTemperature, aa, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Bereich_11C = New Poly2
             Bereich_11C.AddPoint(Punkt(31))
             Bereich_11C.AddPoint(Punkt(73))
-            Detail.CreateHeatBoundary(BoundaryType.outside, Bereich_11C, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.ExternalSurfaceReferencedToExternalTemperature, Bereich_11C, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' Membranundichtheit
             Dim Membran = New Poly2
             Membran.AddPoint(Punkt(0))
             Membran.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.InternalSurfaceReferencedToInternalTemperature, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Bereich_17 = New Poly2
             Bereich_17.AddPoint(Punkt(0))
             Bereich_17.AddPoint(Punkt(5))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.InternalSurfaceReferencedToInternalTemperature, Bereich_17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Wirkungslaenge räumlicher Wärmedurchgangskoeffizient
 
@@ -222,10 +222,10 @@ Partial Public Class Form_Waermebruecke_bauen
 
             Select Case Berechnungsart
                 Case 0, 1
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.PsiValueCalculation
 
                 Case 2
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.CalculationOfBoth
 
             End Select
 
@@ -460,7 +460,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_2.AddPoint(Punkt(11))
             Bereich_2.AddPoint(Punkt(12))
 
-            Detail.CreateHeatArea(Bereich_2, Material_Luft, , eMeshDensity.middle)
+            Detail.CreateHeatArea(Bereich_2, Material_Luft, , eMeshDensity.MeshDensityMedium)
 
 
             Dim Bereich_3 As New Poly2
@@ -470,7 +470,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_3.AddPoint(Punkt(22))
             Bereich_3.AddPoint(Punkt(23))
 
-            Detail.CreateHeatArea(Bereich_3, Material_3, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_3, Material_3, , eMeshDensity.MeshDensityCoarse)
 
 
             Dim Bereich_4 As New Poly2
@@ -483,7 +483,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' The left strip uses the same material as the right strip (Material_3), so layer 2 is
             ' uniform on both sides.
-            Detail.CreateHeatArea(Bereich_4, Material_3, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_4, Material_3, , eMeshDensity.MeshDensityCoarse)
 
 
             Dim Bereich_5 As New Poly2
@@ -498,14 +498,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_5.AddPoint(Punkt(45))
             Bereich_5.AddPoint(Punkt(46))
 
-            Detail.CreateHeatArea(Bereich_5, Material_5, , eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_5, Material_5, , eMeshDensity.MeshDensityCoarse)
 
 
             Dim aa = New Poly2
             aa.AddPoint(Punkt(46))
             aa.AddPoint(Punkt(45))
             aa.AddPoint(Punkt(44))
-            Detail.CreateHeatBoundary(BoundaryType.outside, aa, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.ExternalSurfaceReferencedToExternalTemperature, aa, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             ' Membranundichtheit
@@ -517,7 +517,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Membran.AddPoint(Punkt(5))
             Membran.AddPoint(Punkt(0))
             Membran.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.InternalSurfaceReferencedToInternalTemperature, Membran, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             '_____________________________________________________________________
             ' Wirkungslaenge räumlicher Wärmedurchgangskoeffizient
@@ -531,10 +531,10 @@ Partial Public Class Form_Waermebruecke_bauen
 
             Select Case Berechnungsart
                 Case 0, 1
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.PsiValueCalculation
 
                 Case 2
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.CalculationOfBoth
 
             End Select
 

@@ -161,35 +161,35 @@ Partial Public Class Form_Waermebruecke_bauen
             mauerWerk1.AddPoint(Punkt(4))
             mauerWerk1.AddPoint(Punkt(5))
             mauerWerk1.AddPoint(Punkt(6))
-            psiDetail.CreateHeatArea(mauerWerk1, Material_beheizt, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(mauerWerk1, Material_beheizt, False, PlugIns.PsiTherm.eMeshDensity.Standard, False)
             'Verstärkung
             Dim Wand_2 As New CyMath.Geo2D.Poly2
             Wand_2.AddPoint(Punkt(10))
             Wand_2.AddPoint(Punkt(11))
             Wand_2.AddPoint(Punkt(12))
             Wand_2.AddPoint(Punkt(13))
-            psiDetail.CreateHeatArea(Wand_2, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Wand_2, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
             'Sturz
             Dim Draufsicht_Sturz As New CyMath.Geo2D.Poly2
             Draufsicht_Sturz.AddPoint(Punkt(40))
             Draufsicht_Sturz.AddPoint(Punkt(41))
             Draufsicht_Sturz.AddPoint(Punkt(42))
             Draufsicht_Sturz.AddPoint(Punkt(43))
-            psiDetail.CreateHeatArea(Draufsicht_Sturz, Material_Stein_2, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Draufsicht_Sturz, Material_Stein_2, False, PlugIns.PsiTherm.eMeshDensity.Standard, False)
             'Restauflager
             Dim Ansicht_Auflager As New CyMath.Geo2D.Poly2
             Ansicht_Auflager.AddPoint(Punkt(20))
             Ansicht_Auflager.AddPoint(Punkt(21))
             Ansicht_Auflager.AddPoint(Punkt(22))
             Ansicht_Auflager.AddPoint(Punkt(23))
-            psiDetail.CreateHeatArea(Ansicht_Auflager, Material_Stein_3, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Ansicht_Auflager, Material_Stein_3, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
             'Dämmung
             Dim Ansicht_Daemmung As New CyMath.Geo2D.Poly2
             Ansicht_Daemmung.AddPoint(Punkt(60))
             Ansicht_Daemmung.AddPoint(Punkt(61))
             Ansicht_Daemmung.AddPoint(Punkt(62))
             Ansicht_Daemmung.AddPoint(Punkt(63))
-            psiDetail.CreateHeatArea(Ansicht_Daemmung, Material_Daemmung, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Ansicht_Daemmung, Material_Daemmung, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
             Daemmung_einfuegen(psiDetail, Punkt(61), Punkt(60), Punkt(62), Punkt(63))
             'Ansicht_innere_Verstärkung
             Dim Ansicht_innere_Verstaerkung As New CyMath.Geo2D.Poly2
@@ -197,21 +197,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Ansicht_innere_Verstaerkung.AddPoint(Punkt(81))
             Ansicht_innere_Verstaerkung.AddPoint(Punkt(82))
             Ansicht_innere_Verstaerkung.AddPoint(Punkt(83))
-            psiDetail.CreateHeatArea(Ansicht_innere_Verstaerkung, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(Ansicht_innere_Verstaerkung, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             'Ansicht_innerer_Putz
             Dim Ansicht_innerer_Putz As New CyMath.Geo2D.Poly2
             Ansicht_innerer_Putz.AddPoint(Punkt(90))
             Ansicht_innerer_Putz.AddPoint(Punkt(91))
             Ansicht_innerer_Putz.AddPoint(Punkt(92))
             Ansicht_innerer_Putz.AddPoint(Punkt(93))
-            psiDetail.CreateHeatArea(Ansicht_innerer_Putz, Mo2, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Ansicht_innerer_Putz, Mo2, False, PlugIns.PsiTherm.eMeshDensity.Standard, False)
             Daemmung_einfuegen(psiDetail, Punkt(90), Punkt(91), Punkt(93), Punkt(92))
             'Beschnitt
             Dim Ansicht_Beschnitt As New CyMath.Geo2D.Poly2
             Ansicht_Beschnitt.AddPoint(Punkt(50))
             Ansicht_Beschnitt.AddPoint(Punkt(51))
             Ansicht_Beschnitt.AddPoint(Punkt(52))
-            psiDetail.CreateHeatArea(Ansicht_Beschnitt, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(Ansicht_Beschnitt, Material_Stein_1, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             'Ansicht_Putz
             Dim Ansicht_Putz As New CyMath.Geo2D.Poly2
             Ansicht_Putz.AddPoint(Punkt(70))
@@ -219,7 +219,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ansicht_Putz.AddPoint(Punkt(72))
             Ansicht_Putz.AddPoint(Punkt(73))
             Ansicht_Putz.AddPoint(Punkt(74))
-            psiDetail.CreateHeatArea(Ansicht_Putz, Material_unbeheizt, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(Ansicht_Putz, Material_unbeheizt, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             'Verweis auf nächsten unit
             Dim Außen_Unit_1 As New CyMath.Geo2D.Poly2
             Außen_Unit_1.AddPoint(Punkt(42))
@@ -228,26 +228,26 @@ Partial Public Class Form_Waermebruecke_bauen
             ' the edges 1-6 and 2-1 at the origin. Each takes its own colour, text and values from
             ' the matching RB_ fields.
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.outside, Außen_Unit_1,
+                PlugIns.PsiTherm.BoundaryType.AussenVerweis, Außen_Unit_1,
                 RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             Dim Außen_Unit_2 As New CyMath.Geo2D.Poly2
             Außen_Unit_2.AddPoint(Punkt(62))
             Außen_Unit_2.AddPoint(Punkt(43))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.outside, Außen_Unit_2,
+                PlugIns.PsiTherm.BoundaryType.AussenVerweis, Außen_Unit_2,
                 RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             'Verweis auf vorherigen unit
             Dim Innen_Unit_1 As New CyMath.Geo2D.Poly2
             Innen_Unit_1.AddPoint(Punkt(1))
             Innen_Unit_1.AddPoint(Punkt(6))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.inside, Innen_Unit_1,
+                PlugIns.PsiTherm.BoundaryType.InnenVerweis, Innen_Unit_1,
                 RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             Dim Innen_Unit_2 As New CyMath.Geo2D.Poly2
             Innen_Unit_2.AddPoint(Punkt(2))
             Innen_Unit_2.AddPoint(Punkt(1))
             psiDetail.CreateHeatBoundary(
-                PlugIns.PsiTherm.BoundaryType.inside, Innen_Unit_2,
+                PlugIns.PsiTherm.BoundaryType.InnenVerweis, Innen_Unit_2,
                 RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'U-Wert-Wärmeflussabschnitt
             Dim Wirkungslaenge_Schnitt1_Anfang As CyMath.Vector2 = Punkt(200)
@@ -259,9 +259,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechungsart
             Select Case Berechnungsart
                 Case 0, 1
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.TwoDimensional
                 Case 2
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.ThreeDimensional
             End Select
             'Vermassung
             If Berechnungsart = 0 Or Berechnungsart = 1 Then

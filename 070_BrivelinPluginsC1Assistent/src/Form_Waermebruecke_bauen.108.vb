@@ -84,7 +84,7 @@ Partial Public Class Form_Waermebruecke_bauen
             P2.AddPoint(Punkt(12))
             P2.AddPoint(Punkt(13))
 
-            PsiThermView.CreateHeatArea(P2, Daemmung, , eMeshDensity.middle)
+            PsiThermView.CreateHeatArea(P2, Daemmung, , eMeshDensity.Normal)
 
             'Beton
             Dim P3 As New Poly2
@@ -94,7 +94,7 @@ Partial Public Class Form_Waermebruecke_bauen
             P3.AddPoint(Punkt(32))
             P3.AddPoint(Punkt(33))
 
-            PsiThermView.CreateHeatArea(P3, Holzbalken, , eMeshDensity.middle)
+            PsiThermView.CreateHeatArea(P3, Holzbalken, , eMeshDensity.Normal)
 
             ' The corners are passed in a different order than the polygon above was built in;
             ' keep this order when the points change.
@@ -118,7 +118,7 @@ Partial Public Class Form_Waermebruecke_bauen
             P5.AddPoint(Punkt(22))
             P5.AddPoint(Punkt(23))
 
-            PsiThermView.CreateHeatArea(P5, Mauerwerk, , eMeshDensity.middle)
+            PsiThermView.CreateHeatArea(P5, Mauerwerk, , eMeshDensity.Normal)
 
             Dim P5a As New Poly2
 
@@ -127,7 +127,7 @@ Partial Public Class Form_Waermebruecke_bauen
             P5a.AddPoint(Punkt(62))
             P5a.AddPoint(Punkt(63))
 
-            PsiThermView.CreateHeatArea(P5a, Daemmplatte, , eMeshDensity.middle)
+            PsiThermView.CreateHeatArea(P5a, Daemmplatte, , eMeshDensity.Normal)
 
             Daemmung_einfuegen(PsiThermView, Punkt(61), Punkt(60), Punkt(62), Punkt(63))
 
@@ -138,7 +138,7 @@ Partial Public Class Form_Waermebruecke_bauen
             P6.AddPoint(Punkt(51))
             P6.AddPoint(Punkt(52))
 
-            PsiThermView.CreateHeatArea(P6, Daemmung, , eMeshDensity.tenuous)
+            PsiThermView.CreateHeatArea(P6, Daemmung, , eMeshDensity.Dense)
 
             'Außenputz
             Dim P7 As New Poly2
@@ -149,7 +149,7 @@ Partial Public Class Form_Waermebruecke_bauen
             P7.AddPoint(Punkt(73))
             P7.AddPoint(Punkt(74))
 
-            PsiThermView.CreateHeatArea(P7, Luft, , eMeshDensity.tenuous)
+            PsiThermView.CreateHeatArea(P7, Luft, , eMeshDensity.Dense)
 
             'Randbedingungen
             Dim PR1 As New Poly2
@@ -157,28 +157,28 @@ Partial Public Class Form_Waermebruecke_bauen
             PR1.AddPoint(Punkt(42))
             PR1.AddPoint(Punkt(43))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.outside, PR1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, PR1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim PR2 As New Poly2
 
             PR2.AddPoint(Punkt(62))
             PR2.AddPoint(Punkt(43))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.outside, PR2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, PR2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim PR3 As New Poly2
 
             PR3.AddPoint(Punkt(1))
             PR3.AddPoint(Punkt(6))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, PR3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.Interior, PR3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim PR4 As New Poly2
 
             PR4.AddPoint(Punkt(2))
             PR4.AddPoint(Punkt(1))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, PR4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.Interior, PR4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' In Detail_108021_Abmessungen these lengths are the distances 220-221 and 222-223.
             ' Those are the same pairs dimensioned below, so the U-value length always matches the
@@ -188,9 +188,9 @@ Partial Public Class Form_Waermebruecke_bauen
 
             'Berechnungsart
             If Auswahl_Temp = 0 Or Auswahl_Temp = 1 Then
-                PsiThermView.CalculationType = eCalculationType.psiValue
+                PsiThermView.CalculationType = eCalculationType.PsiHeatFlux
             ElseIf Auswahl_Temp = 2 Then
-                PsiThermView.CalculationType = eCalculationType.fRSI
+                PsiThermView.CalculationType = eCalculationType.Psi1D
             End If
 
             ' Dimension chains are drawn only for the heat-flux choices; with Psi1D they are left
@@ -244,7 +244,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Anzahl_Auswahlfelder.
         Dim Auswahl_Materialien(10) As IAECMaterial
 
-        Call Berechungsart_Setzen(eCalculationType.psiValue, True, False, False, False, False, False)
+        Call Berechungsart_Setzen(eCalculationType.PsiHeatFlux, True, False, False, False, False, False)
 
         'Materialien einstellen:
 

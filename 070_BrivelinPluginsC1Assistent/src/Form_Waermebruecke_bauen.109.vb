@@ -99,7 +99,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Bereich.AddPoint(punkt(3))
 
 
-            PsiTherm.CreateHeatArea(polygon_Bereich, Material_Putz, False, eMeshDensity.middle, False)
+            PsiTherm.CreateHeatArea(polygon_Bereich, Material_Putz, False, eMeshDensity.Normal, False)
 
             ' TH3 oberer Teil
             Dim polygon_TH3_Nadler As New Poly2
@@ -107,7 +107,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_TH3_Nadler.AddPoint(punkt(2))
             polygon_TH3_Nadler.AddPoint(punkt(8))
             polygon_TH3_Nadler.AddPoint(punkt(5))
-            PsiTherm.CreateHeatArea(polygon_TH3_Nadler, Material_Mauerwerk_YTONG_WD, False, eMeshDensity.gross, False)
+            PsiTherm.CreateHeatArea(polygon_TH3_Nadler, Material_Mauerwerk_YTONG_WD, False, eMeshDensity.Coarse, False)
             Call Daemmung_einfuegen(PsiTherm, punkt(1), punkt(2), punkt(5))
 
 
@@ -117,7 +117,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_TH3_Nadler_2.AddPoint(punkt(8))
             polygon_TH3_Nadler_2.AddPoint(punkt(4))
             polygon_TH3_Nadler_2.AddPoint(punkt(9))
-            PsiTherm.CreateHeatArea(polygon_TH3_Nadler_2, Material_Mauerwerk_Ton_30N, False, eMeshDensity.middle, False)
+            PsiTherm.CreateHeatArea(polygon_TH3_Nadler_2, Material_Mauerwerk_Ton_30N, False, eMeshDensity.Normal, False)
 
             Call Daemmung_einfuegen(PsiTherm, punkt(8), punkt(4), punkt(10))
             Call Daemmung_einfuegen(PsiTherm, punkt(7), punkt(10), punkt(9))
@@ -129,7 +129,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_TP2.AddPoint(punkt(102))
             polygon_TP2.AddPoint(punkt(103))
 
-            PsiTherm.CreateHeatArea(polygon_TP2, Material_Mauerwerk_Multipor_WA, False, eMeshDensity.tenuous, False)
+            PsiTherm.CreateHeatArea(polygon_TP2, Material_Mauerwerk_Multipor_WA, False, eMeshDensity.Fine, False)
 
 
             ' Region Dach_Putz
@@ -138,7 +138,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Dach_Putz.AddPoint(punkt(21))
             polygon_Dach_Putz.AddPoint(punkt(22))
             polygon_Dach_Putz.AddPoint(punkt(23))
-            PsiTherm.CreateHeatArea(polygon_Dach_Putz, Material_Mauerwerk_Dach_EPS_Multipor, False, eMeshDensity.tenuous, False)
+            PsiTherm.CreateHeatArea(polygon_Dach_Putz, Material_Mauerwerk_Dach_EPS_Multipor, False, eMeshDensity.Fine, False)
 
 
             '*****************************************************************************
@@ -148,7 +148,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Mauer_4.AddPoint(punkt(141))
             polygon_Mauer_4.AddPoint(punkt(142))
             polygon_Mauer_4.AddPoint(punkt(143))
-            PsiTherm.CreateHeatArea(polygon_Mauer_4, Material_Mauerwerk_3, False, eMeshDensity.tenuous, False)
+            PsiTherm.CreateHeatArea(polygon_Mauer_4, Material_Mauerwerk_3, False, eMeshDensity.Fine, False)
 
             Call Daemmung_einfuegen(PsiTherm, punkt(141), punkt(142), punkt(140), punkt(143))
 
@@ -159,7 +159,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Mauer_3.AddPoint(punkt(182))
             polygon_Mauer_3.AddPoint(punkt(183))
 
-            PsiTherm.CreateHeatArea(polygon_Mauer_3, Material_Dach_YTONG, False, eMeshDensity.tenuous, False)
+            PsiTherm.CreateHeatArea(polygon_Mauer_3, Material_Dach_YTONG, False, eMeshDensity.Fine, False)
 
 
 
@@ -173,7 +173,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Daemmung_i.AddPoint(punkt(64))
             polygon_Daemmung_i.AddPoint(punkt(65))
 
-            PsiTherm.CreateHeatArea(polygon_Daemmung_i, Material_Mauerwerk_Dach_EPS, False, eMeshDensity.gross, False)
+            PsiTherm.CreateHeatArea(polygon_Daemmung_i, Material_Mauerwerk_Dach_EPS, False, eMeshDensity.Coarse, False)
 
             ' Region Daemmung_a  punkte 80 bis 83
             Dim polygon_Daemmung_a As New Poly2
@@ -182,7 +182,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Daemmung_a.AddPoint(punkt(82))
             polygon_Daemmung_a.AddPoint(punkt(83))
 
-            PsiTherm.CreateHeatArea(polygon_Daemmung_a, Material_Daemmung_WA, False, eMeshDensity.tenuous, False)
+            PsiTherm.CreateHeatArea(polygon_Daemmung_a, Material_Daemmung_WA, False, eMeshDensity.Fine, False)
 
             Dim polygon_Daemmung_a_1 As New Poly2
             polygon_Daemmung_a_1.AddPoint(punkt(70))
@@ -190,7 +190,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Daemmung_a_1.AddPoint(punkt(72))
             polygon_Daemmung_a_1.AddPoint(punkt(73))
 
-            PsiTherm.CreateHeatArea(polygon_Daemmung_a_1, Material_Unsichtbar, False, eMeshDensity.middle, False)
+            PsiTherm.CreateHeatArea(polygon_Daemmung_a_1, Material_Unsichtbar, False, eMeshDensity.Normal, False)
 
             ' Region Daemmung_a_2  punkte 90, 91, 92, 93
             Dim polygon_Daemmung_a_2 As New Poly2
@@ -198,7 +198,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Daemmung_a_2.AddPoint(punkt(91))
             polygon_Daemmung_a_2.AddPoint(punkt(92))
             polygon_Daemmung_a_2.AddPoint(punkt(93))
-            PsiTherm.CreateHeatArea(polygon_Daemmung_a_2, Material_Sichtbar, False, eMeshDensity.tenuous, False)
+            PsiTherm.CreateHeatArea(polygon_Daemmung_a_2, Material_Sichtbar, False, eMeshDensity.Fine, False)
             Call Daemmung_einfuegen(PsiTherm, punkt(90), punkt(91), punkt(93), punkt(92))
 
             ' Region Decke_i    150-153
@@ -207,7 +207,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Decke_i.AddPoint(punkt(151))
             polygon_Decke_i.AddPoint(punkt(152))
             polygon_Decke_i.AddPoint(punkt(153))
-            PsiTherm.CreateHeatArea(polygon_Decke_i, Material_Mauerwerk_Dach_EPS, False, eMeshDensity.gross, False)
+            PsiTherm.CreateHeatArea(polygon_Decke_i, Material_Mauerwerk_Dach_EPS, False, eMeshDensity.Coarse, False)
 
             ' Region Decke_a    punkte 160-163
             Dim polygon_Decke_a As New Poly2
@@ -215,7 +215,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_Decke_a.AddPoint(punkt(161))
             polygon_Decke_a.AddPoint(punkt(162))
             polygon_Decke_a.AddPoint(punkt(163))
-            PsiTherm.CreateHeatArea(polygon_Decke_a, Material_Mauerwerk_Dach_EPS_Multipor, False, eMeshDensity.tenuous, False)
+            PsiTherm.CreateHeatArea(polygon_Decke_a, Material_Mauerwerk_Dach_EPS_Multipor, False, eMeshDensity.Fine, False)
 
 
             ' Randbedingungen einfuegen
@@ -228,26 +228,26 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_RB_Aussen_1.AddPoint(punkt(143))
             ' Outer edges use constant heat flux and interior edges use constant temperature, each
             ' with the enum names as the library spells them.
-            PsiTherm.CreateHeatBoundary(BoundaryType.outside, polygon_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantHeatFlux, polygon_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Balkon Außen
             Dim polygon_RB_Aussen_2 As New Poly2
             polygon_RB_Aussen_2.AddPoint(punkt(143))
             polygon_RB_Aussen_2.AddPoint(punkt(92))
-            PsiTherm.CreateHeatBoundary(BoundaryType.outside, polygon_RB_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantHeatFlux, polygon_RB_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' Innen
             Dim polygon_RB_Innen_1 As New Poly2
             polygon_RB_Innen_1.AddPoint(punkt(1))
             polygon_RB_Innen_1.AddPoint(punkt(65))
             polygon_RB_Innen_1.AddPoint(punkt(64))
-            PsiTherm.CreateHeatBoundary(BoundaryType.inside, polygon_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantTempreture, polygon_RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' Innen links
             Dim polygon_RB_Innen_2 As New Poly2
             polygon_RB_Innen_2.AddPoint(punkt(1))
             polygon_RB_Innen_2.AddPoint(punkt(3))
-            PsiTherm.CreateHeatBoundary(BoundaryType.inside, polygon_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantTempreture, polygon_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Balkondecke   punkte 150, 153, 103
             Dim polygon_RB_Innen_3 As New Poly2
@@ -256,7 +256,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon_RB_Innen_3.AddPoint(punkt(103))
             ' The slab ceiling reuses the Innen_2 settings, so it gets the same colour, text,
             ' temperatures and resistances as the left interior edge.
-            PsiTherm.CreateHeatBoundary(BoundaryType.inside, polygon_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm.CreateHeatBoundary(BoundaryType.BTConstantTempreture, polygon_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'U-Wert Schnitte einfügen
@@ -277,10 +277,10 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Betrachtungstyp
 
                 Case 0, 1
-                    PsiTherm.CalculationType = eCalculationType.psiValue
+                    PsiTherm.CalculationType = eCalculationType.Psi
 
                 Case 2
-                    PsiTherm.CalculationType = eCalculationType.fRSI 'U-Wert Formel nach ISO 6946
+                    PsiTherm.CalculationType = eCalculationType.U 'U-Wert Formel nach ISO 6946
 
             End Select
             '*********************************************

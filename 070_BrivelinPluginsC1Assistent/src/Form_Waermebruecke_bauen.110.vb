@@ -55,21 +55,21 @@ Partial Public Class Form_Waermebruecke_bauen
             F_1.AddPoint(Punkt(3)) ' Wand oben
             F_1.AddPoint(Punkt(4)) ' Wand oben außen
             F_1.AddPoint(Punkt(5)) ' Wand außen unten
-            Detail.CreateHeatArea(F_1, Material_Waermeschutz, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(F_1, Material_Waermeschutz, False, eMeshDensity.mdCoarse, False)
 
             Dim F_1u2 As New Poly2 ' Wand oben unter Dach
             F_1u2.AddPoint(Punkt(10))
             F_1u2.AddPoint(Punkt(11))
             F_1u2.AddPoint(Punkt(12))
             F_1u2.AddPoint(Punkt(13))
-            Detail.CreateHeatArea(F_1u2, Material_Putz, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(F_1u2, Material_Putz, False, eMeshDensity.mdFine, False)
 
             Dim F_1u3 As New Poly2 ' Wand oben unter dach
             F_1u3.AddPoint(Punkt(20))
             F_1u3.AddPoint(Punkt(21))
             F_1u3.AddPoint(Punkt(22))
             F_1u3.AddPoint(Punkt(23))
-            Detail.CreateHeatArea(F_1u3, Material_Mauerwerk_YTONG, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(F_1u3, Material_Mauerwerk_YTONG, False, eMeshDensity.mdFine, False)
 
             Call Daemmung_einfuegen(Detail, Punkt(23), Punkt(20), Punkt(22))
 
@@ -78,14 +78,14 @@ Partial Public Class Form_Waermebruecke_bauen
             F_1u3u1.AddPoint(Punkt(31))
             F_1u3u1.AddPoint(Punkt(32))
             F_1u3u1.AddPoint(Punkt(33))
-            Detail.CreateHeatArea(F_1u3u1, Material_Putz_aussen, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(F_1u3u1, Material_Putz_aussen, False, eMeshDensity.mdFine, False)
 
             Dim F_2 As New Poly2 ' Dachisolierung
             F_2.AddPoint(Punkt(50))
             F_2.AddPoint(Punkt(51))
             F_2.AddPoint(Punkt(52))
             F_2.AddPoint(Punkt(53))
-            Detail.CreateHeatArea(F_2, Material_Dach, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(F_2, Material_Dach, False, eMeshDensity.mdFine, False)
 
 
             Dim F_3 As New Poly2 ' Hinterlüftung Dach
@@ -93,14 +93,14 @@ Partial Public Class Form_Waermebruecke_bauen
             F_3.AddPoint(Punkt(61))
             F_3.AddPoint(Punkt(62))
             F_3.AddPoint(Punkt(63))
-            Detail.CreateHeatArea(F_3, Material_unsichtbar, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(F_3, Material_unsichtbar, False, eMeshDensity.mdMedium, False)
 
             Dim F_5 As New Poly2 ' Außenwand
             F_5.AddPoint(Punkt(70))
             F_5.AddPoint(Punkt(71))
             F_5.AddPoint(Punkt(72))
             F_5.AddPoint(Punkt(73))
-            Detail.CreateHeatArea(F_5, Material_Mauerwerk_Aussenwand, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(F_5, Material_Mauerwerk_Aussenwand, False, eMeshDensity.mdFine, False)
 
             Call Daemmung_einfuegen(Detail, Punkt(71), Punkt(70), Punkt(72))
 
@@ -109,7 +109,7 @@ Partial Public Class Form_Waermebruecke_bauen
             F_6.AddPoint(Punkt(81))
             F_6.AddPoint(Punkt(82))
             F_6.AddPoint(Punkt(83))
-            Detail.CreateHeatArea(F_6, Material_Mauerwerk_Aussenwand, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(F_6, Material_Mauerwerk_Aussenwand, False, eMeshDensity.mdFine, False)
 
             Call Daemmung_einfuegen(Detail, Punkt(81), Punkt(80), Punkt(82))
 
@@ -118,38 +118,38 @@ Partial Public Class Form_Waermebruecke_bauen
             F_7.AddPoint(Punkt(91))
             F_7.AddPoint(Punkt(92))
             F_7.AddPoint(Punkt(93))
-            Detail.CreateHeatArea(F_7, Material_YTONG_PP4_37_5, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(F_7, Material_YTONG_PP4_37_5, False, eMeshDensity.mdMedium, False)
 
             Dim F_8 As New Poly2 ' Fensterbank
             F_8.AddPoint(Punkt(100))
             F_8.AddPoint(Punkt(101))
             F_8.AddPoint(Punkt(102))
             F_8.AddPoint(Punkt(103))
-            Detail.CreateHeatArea(F_8, Material_YTONG_PP4_37_5, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(F_8, Material_YTONG_PP4_37_5, False, eMeshDensity.mdMedium, False)
 
             Dim RB_1 As New Poly2
             RB_1.AddPoint(Punkt(32))
             RB_1.AddPoint(Punkt(31))
             ' RB_1 and RB_2 meet at Punkt(31), so the outside boundary runs unbroken from the wall
             ' face onto the roof top.
-            Detail.CreateHeatBoundary(BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.btAirInAir, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB_2 As New Poly2
             RB_2.AddPoint(Punkt(31))
             RB_2.AddPoint(Punkt(73))
-            Detail.CreateHeatBoundary(BoundaryType.outside, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.btAirInAir, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim RB_3 As New Poly2
             RB_3.AddPoint(Punkt(0))
             RB_3.AddPoint(Punkt(1))
             ' RB_3 and RB_4 both start at Punkt(0), the inner corner, and together cover both
             ' inner faces.
-            Detail.CreateHeatBoundary(BoundaryType.inside, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.btWallAir, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim RB_4 As New Poly2
             RB_4.AddPoint(Punkt(0))
             RB_4.AddPoint(Punkt(5))
-            Detail.CreateHeatBoundary(BoundaryType.inside, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.btWallAir, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             ' The section lengths come from Wirkungslaenge, which is filled from the
@@ -160,11 +160,11 @@ Partial Public Class Form_Waermebruecke_bauen
             '' Berechnungsart 
             Select Case Berechnungsart
                 Case 0
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.ctPsiAndTemperature
                 Case 1
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.ctPsiAndTemperature
                 Case 2
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.ctPsiAndUValue
             End Select
 
 

@@ -50,7 +50,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly1.AddPoint(Punkt(3))
             poly1.AddPoint(Punkt(4))
             poly1.AddPoint(Punkt(5))
-            pco.CreateHeatArea(poly1, dämmung, False, eMeshDensity.middle, False)
+            pco.CreateHeatArea(poly1, dämmung, False, eMeshDensity.Normal, False)
 
             ' Wärmedämmung
             Dim poly2 As New Poly2
@@ -58,7 +58,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(11))
             poly2.AddPoint(Punkt(12))
             poly2.AddPoint(Punkt(13))
-            pco.CreateHeatArea(poly2, eps, False, eMeshDensity.tenuous, False)
+            pco.CreateHeatArea(poly2, eps, False, eMeshDensity.Fein, False)
 
             ' Verlängerung
             Dim poly3 As New Poly2
@@ -66,7 +66,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly3.AddPoint(Punkt(31))
             poly3.AddPoint(Punkt(32))
             poly3.AddPoint(Punkt(33))
-            pco.CreateHeatArea(poly3, stb, False, eMeshDensity.middle, False)
+            pco.CreateHeatArea(poly3, stb, False, eMeshDensity.Normal, False)
 
             'Putz 1
             Dim poly4 As New Poly2
@@ -74,7 +74,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly4.AddPoint(Punkt(51))
             poly4.AddPoint(Punkt(52))
             poly4.AddPoint(Punkt(53))
-            pco.CreateHeatArea(poly4, putz1, False, eMeshDensity.tenuous, False)
+            pco.CreateHeatArea(poly4, putz1, False, eMeshDensity.Fein, False)
 
             ' Luft
             Dim poly5 As New Poly2
@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly5.AddPoint(Punkt(61))
             poly5.AddPoint(Punkt(62))
             poly5.AddPoint(Punkt(63))
-            pco.CreateHeatArea(poly5, luft, False, eMeshDensity.middle, False)
+            pco.CreateHeatArea(poly5, luft, False, eMeshDensity.Mittel, False)
 
             ' Putz 2
             Dim poly6 As New Poly2
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly6.AddPoint(Punkt(71))
             poly6.AddPoint(Punkt(72))
             poly6.AddPoint(Punkt(73))
-            pco.CreateHeatArea(poly6, putz2, False, eMeshDensity.tenuous, False)
+            pco.CreateHeatArea(poly6, putz2, False, eMeshDensity.Fein, False)
 
             ' Dämmung Innen
             Daemmung_einfuegen(pco, Punkt(71), Punkt(70), Punkt(72))
@@ -100,7 +100,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly7.AddPoint(Punkt(81))
             poly7.AddPoint(Punkt(82))
             poly7.AddPoint(Punkt(83))
-            pco.CreateHeatArea(poly7, eps, False, eMeshDensity.middle, False)
+            pco.CreateHeatArea(poly7, eps, False, eMeshDensity.Mittel, False)
 
             ' Dichtung
             Dim poly8 As New Poly2
@@ -108,7 +108,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly8.AddPoint(Punkt(91))
             poly8.AddPoint(Punkt(92))
             poly8.AddPoint(Punkt(93))
-            pco.CreateHeatArea(poly8, dichtung, False, eMeshDensity.middle, False)
+            pco.CreateHeatArea(poly8, dichtung, False, eMeshDensity.Normal, False)
 
             ' Dämmung
             Dim poly9 As New Poly2
@@ -116,7 +116,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly9.AddPoint(Punkt(101))
             poly9.AddPoint(Punkt(102))
             poly9.AddPoint(Punkt(103))
-            pco.CreateHeatArea(poly9, eps, False, eMeshDensity.middle, False)
+            pco.CreateHeatArea(poly9, eps, False, eMeshDensity.Mittel, False)
 
             ' Dampfsperre
             Dim poly10 As New Poly2
@@ -124,7 +124,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly10.AddPoint(Punkt(111))
             poly10.AddPoint(Punkt(112))
             poly10.AddPoint(Punkt(113))
-            pco.CreateHeatArea(poly10, dampfsperre, False, eMeshDensity.middle, False)
+            pco.CreateHeatArea(poly10, dampfsperre, False, eMeshDensity.Mittel, False)
 
             ' Dämmung Innen
             Daemmung_einfuegen(pco, Punkt(110), Punkt(113), Punkt(111))
@@ -138,25 +138,25 @@ Partial Public Class Form_Waermebruecke_bauen
             polyRB1.AddPoint(Punkt(31))
             polyRB1.AddPoint(Punkt(30))
             polyRB1.AddPoint(Punkt(92))
-            pco.CreateHeatBoundary(BoundaryType.outside, polyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.User, polyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim polyRB2 As New Poly2
             polyRB2.AddPoint(Punkt(92))
             polyRB2.AddPoint(Punkt(93))
             polyRB2.AddPoint(Punkt(72))
             polyRB2.AddPoint(Punkt(73))
-            pco.CreateHeatBoundary(BoundaryType.outside, polyRB2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.User, polyRB2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim polyRB3 As New Poly2
             ' Both interior boundaries start at Punkt(0).
             polyRB3.AddPoint(Punkt(0))
             polyRB3.AddPoint(Punkt(1))
-            pco.CreateHeatBoundary(BoundaryType.inside, polyRB3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.UserInterior, polyRB3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim polyRB4 As New Poly2
             polyRB4.AddPoint(Punkt(0))
             polyRB4.AddPoint(Punkt(5))
-            pco.CreateHeatBoundary(BoundaryType.inside, polyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            pco.CreateHeatBoundary(BoundaryType.UserInterior, polyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert-Track
             Dim P1U1 As Vector2 = Punkt(200)
@@ -170,9 +170,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Berechnungsart setzen
             Select Case Art
                 Case 0, 1
-                    pco.CalculationType = eCalculationType.psiValue
+                    pco.CalculationType = eCalculationType.PSI_WB_ISO_10211
                 Case 2
-                    pco.CalculationType = eCalculationType.fRSI
+                    pco.CalculationType = eCalculationType.Chi_WB_ISO_14683
             End Select
             ' Masskettenelemente einfügen
             If Art = 0 Or Art = 1 Then

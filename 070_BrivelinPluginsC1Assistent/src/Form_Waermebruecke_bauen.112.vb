@@ -104,7 +104,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Area30_has.AddPoint(Punkt(4))
             Area30_has.AddPoint(Punkt(5))
 
-            PsiDetail1.CreateHeatArea(Area30_has, Material_Leicht_Mauerwerk, False, eMeshDensity.middle, False)
+            PsiDetail1.CreateHeatArea(Area30_has, Material_Leicht_Mauerwerk, False, eMeshDensity.Normal, False)
 
 
             'Erstellung der Innenwand 15cm Kalksandstein
@@ -116,7 +116,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Area15_has.AddPoint(Punkt(12))
             Area15_has.AddPoint(Punkt(13))
 
-            PsiDetail1.CreateHeatArea(Area15_has, Material_Kalksandstein, False, eMeshDensity.tenuous, False)
+            PsiDetail1.CreateHeatArea(Area15_has, Material_Kalksandstein, False, eMeshDensity.High, False)
 
             'Erstellung des Fußbodens 
             Dim Areafussboden_has As Poly2
@@ -126,7 +126,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Areafussboden_has.AddPoint(Punkt(22))
             Areafussboden_has.AddPoint(Punkt(23))
 
-            PsiDetail1.CreateHeatArea(Areafussboden_has, Material_Schotter, False, eMeshDensity.tenuous, False)
+            PsiDetail1.CreateHeatArea(Areafussboden_has, Material_Schotter, False, eMeshDensity.High, False)
 
             'Erstellung der EPS Dämmung
             Daemmung_einfuegen(PsiDetail1, Punkt(23), Punkt(20), Punkt(22))
@@ -139,7 +139,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Decke30_has.AddPoint(Punkt(32))
             Decke30_has.AddPoint(Punkt(33))
 
-            PsiDetail1.CreateHeatArea(Decke30_has, Material_EPS_Daemmung, False, eMeshDensity.middle, False)
+            PsiDetail1.CreateHeatArea(Decke30_has, Material_EPS_Daemmung, False, eMeshDensity.Normal, False)
 
 
             'Erstellung der Zwischendecke 1 Beton
@@ -150,7 +150,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Zwichendecke01_has.AddPoint(Punkt(52))
             Zwichendecke01_has.AddPoint(Punkt(53))
 
-            PsiDetail1.CreateHeatArea(Zwichendecke01_has, Material_Beton, False, eMeshDensity.tenuous, False)
+            PsiDetail1.CreateHeatArea(Zwichendecke01_has, Material_Beton, False, eMeshDensity.High, False)
 
 
             'Erstellung der Luftschicht 
@@ -161,7 +161,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Luftschicht01_has.AddPoint(Punkt(62))
             Luftschicht01_has.AddPoint(Punkt(63))
 
-            PsiDetail1.CreateHeatArea(Luftschicht01_has, Material_Luftschicht, False, eMeshDensity.gross, False)
+            PsiDetail1.CreateHeatArea(Luftschicht01_has, Material_Luftschicht, False, eMeshDensity.Rough, False)
 
             'Erstellung der Zwischendecke 2 Klimamauerstein Multipor
             Dim Zwichendecke02_has As Poly2
@@ -171,7 +171,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Zwichendecke02_has.AddPoint(Punkt(72))
             Zwichendecke02_has.AddPoint(Punkt(73))
 
-            PsiDetail1.CreateHeatArea(Zwichendecke02_has, Material_Klimamauerstein_Multipor, False, eMeshDensity.tenuous, False)
+            PsiDetail1.CreateHeatArea(Zwichendecke02_has, Material_Klimamauerstein_Multipor, False, eMeshDensity.High, False)
 
             ' EPS Dämmung
             Daemmung_einfuegen(PsiDetail1, Punkt(71), Punkt(70), Punkt(72))
@@ -183,7 +183,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Decke15_has.AddPoint(Punkt(81))
             Decke15_has.AddPoint(Punkt(82))
             Decke15_has.AddPoint(Punkt(83))
-            PsiDetail1.CreateHeatArea(Decke15_has, Material_Kalksandstein, False, eMeshDensity.gross, False)
+            PsiDetail1.CreateHeatArea(Decke15_has, Material_Kalksandstein, False, eMeshDensity.Rough, False)
 
             'Erstellung des GK-Platte an der Deckenunterseite (2cm)
             Dim Decke_GK_has As Poly2
@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Decke_GK_has.AddPoint(Punkt(92))
             Decke_GK_has.AddPoint(Punkt(93))
 
-            PsiDetail1.CreateHeatArea(Decke_GK_has, Material_GK_daemmung, False, eMeshDensity.middle, False)
+            PsiDetail1.CreateHeatArea(Decke_GK_has, Material_GK_daemmung, False, eMeshDensity.Normal, False)
 
 
             'Randbedingung
@@ -205,7 +205,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The first outer boundary ends at Punkt(92) and the second starts there, so the two
             ' custom boundaries meet without a gap.
             Rand_Aussen_1_has.AddPoint(Punkt(92))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.outside, Rand_Aussen_1_has, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.Custom, Rand_Aussen_1_has, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Rand_Aussen_2_has As Poly2
             Rand_Aussen_2_has = New Poly2
@@ -213,7 +213,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_Aussen_2_has.AddPoint(Punkt(93))
             Rand_Aussen_2_has.AddPoint(Punkt(72))
             Rand_Aussen_2_has.AddPoint(Punkt(73))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.outside, Rand_Aussen_2_has, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.Custom, Rand_Aussen_2_has, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Rand_Innen_1_has As Poly2
             Rand_Innen_1_has = New Poly2
@@ -221,13 +221,13 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Punkt(5).
             Rand_Innen_1_has.AddPoint(Punkt(0))
             Rand_Innen_1_has.AddPoint(Punkt(1))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.inside, Rand_Innen_1_has, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.Standard, Rand_Innen_1_has, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Rand_Innen_2_has As Poly2
             Rand_Innen_2_has = New Poly2
             Rand_Innen_2_has.AddPoint(Punkt(0))
             Rand_Innen_2_has.AddPoint(Punkt(5))
-            PsiDetail1.CreateHeatBoundary(BoundaryType.inside, Rand_Innen_2_has, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail1.CreateHeatBoundary(BoundaryType.Standard, Rand_Innen_2_has, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'U-Wert-Ebenen bemaßen (Die Länge ist hier begrenzt, falls vorhanden)
@@ -247,10 +247,10 @@ Partial Public Class Form_Waermebruecke_bauen
 
                 ' Any other item data leaves the calculation type as CreatePsiThermView set it.
                 Case 0, 1
-                    PsiDetail1.CalculationType = eCalculationType.psiValue
+                    PsiDetail1.CalculationType = eCalculationType.US_Fusspunkt
 
                 Case 2
-                    PsiDetail1.CalculationType = eCalculationType.fRSI
+                    PsiDetail1.CalculationType = eCalculationType.US_Eckpunkt
 
             End Select
 

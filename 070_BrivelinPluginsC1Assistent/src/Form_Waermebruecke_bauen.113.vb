@@ -77,7 +77,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMR1.AddPoint(Punkt(3)) ' X y
             PolyMR1.AddPoint(Punkt(4)) ' X y
             PolyMR1.AddPoint(Punkt(5)) ' X y
-            Detail.CreateHeatArea(PolyMR1, Material_1, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(PolyMR1, Material_1, False, eMeshDensity.eMeshDensity_Low, False)
 
             ' -- 2
             Dim PolyMR2 As New Geo2D.Poly2
@@ -85,7 +85,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMR2.AddPoint(Punkt(11)) ' X y
             PolyMR2.AddPoint(Punkt(12)) ' X y
             PolyMR2.AddPoint(Punkt(13)) ' X y
-            Detail.CreateHeatArea(PolyMR2, Material_2, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(PolyMR2, Material_2, False, eMeshDensity.eMeshDensity_High, False)
 
             ' -- 3
             Dim PolyMR3 As New Geo2D.Poly2
@@ -93,7 +93,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMR3.AddPoint(Punkt(31)) ' X y
             PolyMR3.AddPoint(Punkt(32)) ' X y
             PolyMR3.AddPoint(Punkt(33)) ' X y
-            Detail.CreateHeatArea(PolyMR3, Material_3, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(PolyMR3, Material_3, False, eMeshDensity.eMeshDensity_Low, False)
 
             ' -- 4
             Dim PolyMR4 As New Geo2D.Poly2
@@ -101,7 +101,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMR4.AddPoint(Punkt(51)) ' X y
             PolyMR4.AddPoint(Punkt(52)) ' X y
             PolyMR4.AddPoint(Punkt(53)) ' X y
-            Detail.CreateHeatArea(PolyMR4, Material_4, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(PolyMR4, Material_4, False, eMeshDensity.eMeshDensity_High, False)
 
             ' -- 5
             Dim PolyMR5 As New Geo2D.Poly2
@@ -109,7 +109,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMR5.AddPoint(Punkt(71)) ' X y
             PolyMR5.AddPoint(Punkt(72)) ' X y
             PolyMR5.AddPoint(Punkt(73)) ' X y
-            Detail.CreateHeatArea(PolyMR5, Material_5, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(PolyMR5, Material_5, False, eMeshDensity.eMeshDensity_High, False)
 
             ' The insulation is placed on the same points as area 5, in the order 71, 70, 72, 73.
             Daemmung_einfuegen(Detail, Punkt(71), Punkt(70), Punkt(72), Punkt(73))
@@ -120,7 +120,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMRI1.AddPoint(Punkt(81))
             PolyMRI1.AddPoint(Punkt(82))
             PolyMRI1.AddPoint(Punkt(83))
-            Detail.CreateHeatArea(PolyMRI1, Material_7, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(PolyMRI1, Material_7, False, eMeshDensity.eMeshDensity_Mid, False)
 
             ' -- Innen 2
             Dim PolyMRI2 As New Geo2D.Poly2
@@ -128,7 +128,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMRI2.AddPoint(Punkt(91))
             PolyMRI2.AddPoint(Punkt(92))
             PolyMRI2.AddPoint(Punkt(93))
-            Detail.CreateHeatArea(PolyMRI2, Material_8, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(PolyMRI2, Material_8, False, eMeshDensity.eMeshDensity_Mid, False)
 
             ' The insulation is placed on the same points as area Innen 2, in the order 90, 93,
             ' 91, 92.
@@ -140,7 +140,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMRLIL.AddPoint(Punkt(101))
             PolyMRLIL.AddPoint(Punkt(102))
             PolyMRLIL.AddPoint(Punkt(103))
-            Detail.CreateHeatArea(PolyMRLIL, Material_2, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(PolyMRLIL, Material_2, False, eMeshDensity.eMeshDensity_Mid, False)
 
             ' -- Rest mit Luft füllen innen rechts
            Dim PolyMRLIR As New Geo2D.Poly2
@@ -148,7 +148,7 @@ Partial Class Form_Waermebruecke_bauen
             PolyMRLIR.AddPoint(Punkt(111))
             PolyMRLIR.AddPoint(Punkt(112))
             PolyMRLIR.AddPoint(Punkt(113))
-            Detail.CreateHeatArea(PolyMRLIR, Material_8, False, eMeshDensity.middle, False) ' dunkle Luft
+            Detail.CreateHeatArea(PolyMRLIR, Material_8, False, eMeshDensity.eMeshDensity_Mid, False) ' dunkle Luft
 
             ' This call passes only three points.
             Daemmung_einfuegen(Detail, Punkt(110), Punkt(113), Punkt(111))
@@ -162,7 +162,7 @@ Partial Class Form_Waermebruecke_bauen
             ' the top of the model down to y = -L.
             Poly.AddPoint(Punkt(32)) ' X y
             Poly.AddPoint(Punkt(31)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_SpecifiedTemperature, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' -- Rand aussen 2
             Dim Poly2 As New Geo2D.Poly2
@@ -172,7 +172,7 @@ Partial Class Form_Waermebruecke_bauen
             Poly2.AddPoint(Punkt(31)) ' X y
             Poly2.AddPoint(Punkt(72)) ' X y
             Poly2.AddPoint(Punkt(73)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Poly2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_SpecifiedTemperature, Poly2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             ' -- Rand innen 1
             Dim Poly_Innen1 As New Geo2D.Poly2
@@ -180,13 +180,13 @@ Partial Class Form_Waermebruecke_bauen
             ' these cut lines.
             Poly_Innen1.AddPoint(Punkt(0)) ' X y
             Poly_Innen1.AddPoint(Punkt(1)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.adiabat, Poly_Innen1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_AdiabaticNormal, Poly_Innen1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' -- Rand innen 2
             Dim Poly_Innen2 As New Geo2D.Poly2
             Poly_Innen2.AddPoint(Punkt(0)) ' X y
             Poly_Innen2.AddPoint(Punkt(5)) ' X y
-            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.adiabat, Poly_Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(PsiTherm.BoundaryType.eBoundary_AdiabaticNormal, Poly_Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' --------------------------------------------------------------------------------------------------
             ' -- U-Wert-Querschnitt-Definition
@@ -206,10 +206,10 @@ Partial Class Form_Waermebruecke_bauen
             Select Case Berechungsart
                 ' Any value other than 0, 1 or 2 leaves the detail's calculation type untouched.
                 Case 2
-                Detail.CalculationType = eCalculationType.fRSI
+                Detail.CalculationType = eCalculationType.eCalculationType_PsiValueFromIsotherm
 
                 Case 0, 1
-                Detail.CalculationType = eCalculationType.psiValue
+                Detail.CalculationType = eCalculationType.eCalculationType_PsiValue
             End Select
 
             ' --------------------------------------------------------------------------------------------------

@@ -92,7 +92,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(3))
             poly2.AddPoint(Punkt(4))
             poly2.AddPoint(Punkt(5))
-            PsiView.CreateHeatArea(poly2, Material_Stahlbeton, False, PsiTherm.eMeshDensity.middle, False)
+            PsiView.CreateHeatArea(poly2, Material_Stahlbeton, False, PsiTherm.eMeshDensity.medium, False)
 
             'Luftschicht Wanne bis Fenster
             '***************************************************************************************************
@@ -101,7 +101,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(11))
             poly2.AddPoint(Punkt(12))
             poly2.AddPoint(Punkt(13))
-            PsiView.CreateHeatArea(poly2, Material_Putz, False, PsiTherm.eMeshDensity.gross, False)
+            PsiView.CreateHeatArea(poly2, Material_Putz, False, PsiTherm.eMeshDensity.coarse, False)
 
             'Beton Stehwand
             '***************************************************************************************************
@@ -110,7 +110,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(21))
             poly2.AddPoint(Punkt(22))
             poly2.AddPoint(Punkt(23))
-            PsiView.CreateHeatArea(poly2, Material_Daemmung, False, PsiTherm.eMeshDensity.gross, False)
+            PsiView.CreateHeatArea(poly2, Material_Daemmung, False, PsiTherm.eMeshDensity.coarse, False)
 
             ' Corners are passed in a different order than the polygon above was built; each
             ' Daemmung_einfuegen call below uses its own sequence.
@@ -123,7 +123,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(31))
             poly2.AddPoint(Punkt(32))
             poly2.AddPoint(Punkt(33))
-            PsiView.CreateHeatArea(poly2, Material_Mauerwerk_YTONG_WM, False, PsiTherm.eMeshDensity.middle, False)
+            PsiView.CreateHeatArea(poly2, Material_Mauerwerk_YTONG_WM, False, PsiTherm.eMeshDensity.medium, False)
 
 
             'Putz verdeckt
@@ -133,7 +133,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(51))
             poly2.AddPoint(Punkt(52))
             poly2.AddPoint(Punkt(53))
-            PsiView.CreateHeatArea(poly2, Material_Fenster, False, PsiTherm.eMeshDensity.gross, False)
+            PsiView.CreateHeatArea(poly2, Material_Fenster, False, PsiTherm.eMeshDensity.coarse, False)
 
 
             'Putz verdeckt
@@ -144,7 +144,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(71))
             poly2.AddPoint(Punkt(72))
             poly2.AddPoint(Punkt(73))
-            PsiView.CreateHeatArea(poly2, Material_Mauerwerk_Multipor_DAA, False, PsiTherm.eMeshDensity.gross, False)
+            PsiView.CreateHeatArea(poly2, Material_Mauerwerk_Multipor_DAA, False, PsiTherm.eMeshDensity.coarse, False)
 
             Daemmung_einfuegen(PsiView, Punkt(71), Punkt(70), Punkt(72), Punkt(73))
 
@@ -155,7 +155,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(81))
             poly2.AddPoint(Punkt(82))
             poly2.AddPoint(Punkt(83))
-            PsiView.CreateHeatArea(poly2, Material_Luft_sichtbar, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(poly2, Material_Luft_sichtbar, False, PsiTherm.eMeshDensity.fine, False)
 
             'Sturz
             poly2 = New Poly2     'Flächenbildendes Polygon der Dämmung innen
@@ -163,7 +163,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(91))
             poly2.AddPoint(Punkt(92))
             poly2.AddPoint(Punkt(93))
-            PsiView.CreateHeatArea(poly2, Material_Schornstein_hinterlueftet_Luftschicht_Volumen, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(poly2, Material_Schornstein_hinterlueftet_Luftschicht_Volumen, False, PsiTherm.eMeshDensity.fine, False)
 
             Daemmung_einfuegen(PsiView, Punkt(90), Punkt(93), Punkt(91), Punkt(92))
 
@@ -172,7 +172,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(101))
             poly2.AddPoint(Punkt(102))
             poly2.AddPoint(Punkt(103))
-            PsiView.CreateHeatArea(poly2, Material_Putz, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(poly2, Material_Putz, False, PsiTherm.eMeshDensity.fine, False)
 
             'Außentemp. 1
             Dim poly2b As Poly2
@@ -184,7 +184,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' The first outside boundary runs 32, 31, 20, 92 and the second starts at Punkt(92),
             ' so both outside boundaries meet at that point.
-            PsiView.CreateHeatBoundary(BoundaryType.outside, poly2b, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.AmbientHeat, poly2b, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Außentemp. 2
             Dim poly2c As Poly2
@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2c.AddPoint(Punkt(72))
             poly2c.AddPoint(Punkt(73))
 
-            PsiView.CreateHeatBoundary(BoundaryType.outside, poly2c, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.AmbientHeat, poly2c, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
 
             'Innentemp. 1 Wand oben
@@ -206,7 +206,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Both interior boundaries start at Punkt(0): this one runs to Punkt(1), the next one
             ' to Punkt(5).
-            PsiView.CreateHeatBoundary(BoundaryType.inside, poly2a, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.InteriorHeat, poly2a, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
 
             Dim poly2d As Poly2
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2d.AddPoint(Punkt(5))
 
 
-            PsiView.CreateHeatBoundary(BoundaryType.inside, poly2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiView.CreateHeatBoundary(BoundaryType.InteriorHeat, poly2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim u_Section_Punkt1 As Vector2
@@ -239,11 +239,11 @@ Partial Public Class Form_Waermebruecke_bauen
 
             'Berechungsart wechseln
             If Berechungsart = 0 Then
-                PsiView.CalculationType = eCalculationType.psiValue
+                PsiView.CalculationType = eCalculationType.U_and_psi
             ElseIf Berechungsart = 1 Then
-                PsiView.CalculationType = eCalculationType.psiValue
+                PsiView.CalculationType = eCalculationType.U_and_psi
             ElseIf Berechungsart = 2 Then
-                PsiView.CalculationType = eCalculationType.fRSI
+                PsiView.CalculationType = eCalculationType.fRsi_and_psi
             End If
 
             ' Dimension chains are added only for types 0 and 1, so a type 2 view gets none.

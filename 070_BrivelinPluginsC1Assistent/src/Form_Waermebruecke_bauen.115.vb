@@ -51,7 +51,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Each area is outlined by its points in the order they are added. The mesh density is
             ' set per area.
-            PTDetail.CreateHeatArea(PolyEstrich, Estrich, False, eMeshDensity.middle, False)
+            PTDetail.CreateHeatArea(PolyEstrich, Estrich, False, eMeshDensity.Normal, False)
 
             Dim PolyBeton As New Torvolio.CyMath.Geo2D.Poly2
             PolyBeton.AddPoint(Punkt(1))
@@ -59,7 +59,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyBeton.AddPoint(Punkt(8))
             PolyBeton.AddPoint(Punkt(5))
 
-            PTDetail.CreateHeatArea(PolyBeton, Daemmung, False, eMeshDensity.gross, False)
+            PTDetail.CreateHeatArea(PolyBeton, Daemmung, False, eMeshDensity.Coarse, False)
 
             Daemmung_einfuegen(PTDetail, Punkt(1), Punkt(2), Punkt(5))
 
@@ -69,7 +69,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyEstrich2.AddPoint(Punkt(8))
             PolyEstrich2.AddPoint(Punkt(4))
             PolyEstrich2.AddPoint(Punkt(9))
-            PTDetail.CreateHeatArea(PolyEstrich2, Mauerwerk_Leicht, False, eMeshDensity.middle, False)
+            PTDetail.CreateHeatArea(PolyEstrich2, Mauerwerk_Leicht, False, eMeshDensity.Normal, False)
 
             Daemmung_einfuegen(PTDetail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(PTDetail, Punkt(7), Punkt(10), Punkt(9))
@@ -84,7 +84,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyStahlbeton.AddPoint(Punkt(25))
 
 
-            PTDetail.CreateHeatArea(PolyStahlbeton, Rohbeton, False, eMeshDensity.tenuous, False)
+            PTDetail.CreateHeatArea(PolyStahlbeton, Rohbeton, False, eMeshDensity.Fine, False)
 
             Dim PolyPutz As New Torvolio.CyMath.Geo2D.Poly2
             PolyPutz.AddPoint(Punkt(30))
@@ -94,7 +94,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyPutz.AddPoint(Punkt(34))
             PolyPutz.AddPoint(Punkt(35))
 
-            PTDetail.CreateHeatArea(PolyPutz, Putz, False, eMeshDensity.gross, False)
+            PTDetail.CreateHeatArea(PolyPutz, Putz, False, eMeshDensity.Coarse, False)
 
             Dim PolyMauerwerk As New Torvolio.CyMath.Geo2D.Poly2
             PolyMauerwerk.AddPoint(Punkt(40))
@@ -102,7 +102,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk.AddPoint(Punkt(42))
             PolyMauerwerk.AddPoint(Punkt(43))
 
-            PTDetail.CreateHeatArea(PolyMauerwerk, Mauerwerk, False, eMeshDensity.tenuous, False)
+            PTDetail.CreateHeatArea(PolyMauerwerk, Mauerwerk, False, eMeshDensity.Fine, False)
 
 
             Dim PolyFliesen As New Torvolio.CyMath.Geo2D.Poly2
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyFliesen.AddPoint(Punkt(65))
 
 
-            PTDetail.CreateHeatArea(PolyFliesen, Klinker, False, eMeshDensity.gross, False)
+            PTDetail.CreateHeatArea(PolyFliesen, Klinker, False, eMeshDensity.Coarse, False)
 
             Dim PolyLuft As New Torvolio.CyMath.Geo2D.Poly2
             PolyLuft.AddPoint(Punkt(80))
@@ -122,7 +122,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyLuft.AddPoint(Punkt(82))
             PolyLuft.AddPoint(Punkt(83))
 
-            PTDetail.CreateHeatArea(PolyLuft, Schwimmbadfliesen, False, eMeshDensity.middle, True)
+            PTDetail.CreateHeatArea(PolyLuft, Schwimmbadfliesen, False, eMeshDensity.Normal, True)
 
 
             Dim PolyStahlbeton2 As New Torvolio.CyMath.Geo2D.Poly2
@@ -131,7 +131,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyStahlbeton2.AddPoint(Punkt(72))
             PolyStahlbeton2.AddPoint(Punkt(73))
 
-            PTDetail.CreateHeatArea(PolyStahlbeton2, Linoleum, False, eMeshDensity.tenuous, False)
+            PTDetail.CreateHeatArea(PolyStahlbeton2, Linoleum, False, eMeshDensity.Fine, False)
 
             Daemmung_einfuegen(PTDetail, Punkt(72), Punkt(73), Punkt(71), Punkt(70))
 
@@ -142,19 +142,19 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_WWB_Aussen.AddPoint(Punkt(61))
             Poly_WWB_Aussen.AddPoint(Punkt(62))
             Poly_WWB_Aussen.AddPoint(Punkt(82))
-            PTDetail.CreateHeatBoundary(BoundaryType.adiabat, Poly_WWB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.InsulationSurface, Poly_WWB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'wwb_innen_1_24_25
             Dim Poli_WWB_Innen_1 As New Poly2
             Poli_WWB_Innen_1.AddPoint(Punkt(24))
             Poli_WWB_Innen_1.AddPoint(Punkt(25))
-            PTDetail.CreateHeatBoundary(BoundaryType.inside, Poli_WWB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.Heated, Poli_WWB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'WWB_Innen_2_1_3
             Dim Poli_WWB_Innen_2 As New Poly2
             Poli_WWB_Innen_2.AddPoint(Punkt(1))
             Poli_WWB_Innen_2.AddPoint(Punkt(3))
-            PTDetail.CreateHeatBoundary(BoundaryType.inside, Poli_WWB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.Heated, Poli_WWB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'WWB_Innen_2_
             Dim Poli_WWB_Innen_3 As New Poly2
@@ -164,7 +164,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poli_WWB_Innen_3.AddPoint(Punkt(81))
             ' This boundary reuses all of the Innen_2 settings, so both heated edges share colour,
             ' text and values.
-            PTDetail.CreateHeatBoundary(BoundaryType.inside, Poli_WWB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PTDetail.CreateHeatBoundary(BoundaryType.Heated, Poli_WWB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'U-Werte Ermittlung
@@ -173,9 +173,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart
             Select Case Abfrage_Berechnungsart
                 Case 0, 1 'Geometrie/Temperatur, Temperatur
-                    PTDetail.CalculationType = PsiTherm.eCalculationType.psiValue
+                    PTDetail.CalculationType = PsiTherm.eCalculationType.UValue
                 Case 2 'Transmission
-                    PTDetail.CalculationType = PsiTherm.eCalculationType.fRSI
+                    PTDetail.CalculationType = PsiTherm.eCalculationType.ISOhoerig
             End Select
 
             ' Dimension chains are added only for types 0 and 1, and not for type 2.

@@ -46,7 +46,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline.AddPoint(Punkt(9))
             polyline.AddPoint(Punkt(3))
 
-            DetailView.CreateHeatArea(polyline, Beton, False, eMeshDensity.middle, False)
+            DetailView.CreateHeatArea(polyline, Beton, False, eMeshDensity.Medium, False)
             'mauer 1 rechts
             Dim polyline_2 As New Geo2D.Poly2
             polyline_2.AddPoint(Punkt(1))
@@ -54,7 +54,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_2.AddPoint(Punkt(8))
             polyline_2.AddPoint(Punkt(5))
 
-            DetailView.CreateHeatArea(polyline_2, mauer_1, False, eMeshDensity.gross, False)
+            DetailView.CreateHeatArea(polyline_2, mauer_1, False, eMeshDensity.Low, False)
 
             Daemmung_einfuegen(DetailView, Punkt(1), Punkt(2), Punkt(5))
             'mauer 2 unten
@@ -64,7 +64,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_4.AddPoint(Punkt(4))
             polyline_4.AddPoint(Punkt(9))
 
-            DetailView.CreateHeatArea(polyline_4, mauer_2, False, eMeshDensity.middle, False)
+            DetailView.CreateHeatArea(polyline_4, mauer_2, False, eMeshDensity.Medium, False)
             Daemmung_einfuegen(DetailView, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(DetailView, Punkt(7), Punkt(10), Punkt(9))
 
@@ -77,7 +77,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_3.AddPoint(Punkt(24))
             polyline_3.AddPoint(Punkt(25))
 
-            DetailView.CreateHeatArea(polyline_3, Dämmung, False, eMeshDensity.tenuous, False)
+            DetailView.CreateHeatArea(polyline_3, Dämmung, False, eMeshDensity.High, False)
             'mauer links unten
             Dim polyline_6 As New Geo2D.Poly2
             polyline_6.AddPoint(Punkt(30))
@@ -85,7 +85,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_6.AddPoint(Punkt(38))
             polyline_6.AddPoint(Punkt(35))
 
-            DetailView.CreateHeatArea(polyline_6, Putz_1, False, eMeshDensity.gross, False)
+            DetailView.CreateHeatArea(polyline_6, Putz_1, False, eMeshDensity.Low, False)
 
             'mauer links oben
             Dim polyline_5 As New Geo2D.Poly2
@@ -94,7 +94,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_5.AddPoint(Punkt(68))
             polyline_5.AddPoint(Punkt(43))
 
-            DetailView.CreateHeatArea(polyline_5, Putz_2, False, eMeshDensity.tenuous, False)
+            DetailView.CreateHeatArea(polyline_5, Putz_2, False, eMeshDensity.High, False)
 
             'mauer rechts unten
             Dim polyline_8 As New Geo2D.Poly2
@@ -103,7 +103,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_8.AddPoint(Punkt(68))
             polyline_8.AddPoint(Punkt(65))
 
-            DetailView.CreateHeatArea(polyline_8, Estrich, False, eMeshDensity.gross, False)
+            DetailView.CreateHeatArea(polyline_8, Estrich, False, eMeshDensity.Low, False)
             'mauer rechts oben
             Dim polyline_9 As New Geo2D.Poly2
             polyline_9.AddPoint(Punkt(70))
@@ -111,7 +111,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_9.AddPoint(Punkt(72))
             polyline_9.AddPoint(Punkt(73))
 
-            DetailView.CreateHeatArea(polyline_9, Beton_2, False, eMeshDensity.tenuous, False)
+            DetailView.CreateHeatArea(polyline_9, Beton_2, False, eMeshDensity.High, False)
             Daemmung_einfuegen(DetailView, Punkt(72), Punkt(73), Punkt(71), Punkt(70))
 
             'Aussen 1
@@ -121,7 +121,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_B_1_1.AddPoint(Punkt(67))
 
 
-            DetailView.CreateHeatBoundary(BoundaryType.outside, polyline_B_1_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.Climatic, polyline_B_1_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Innen 1
             Dim polyline_B_2_1 As New Geo2D.Poly2
@@ -129,7 +129,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_B_2_1.AddPoint(Punkt(24))
             polyline_B_2_1.AddPoint(Punkt(25))
 
-            DetailView.CreateHeatBoundary(BoundaryType.inside, polyline_B_2_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.Boundary, polyline_B_2_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'Innen 2 links
             Dim polyline_B_2_2 As New Geo2D.Poly2
@@ -137,14 +137,14 @@ Partial Public Class Form_Waermebruecke_bauen
             polyline_B_2_2.AddPoint(Punkt(1))
             polyline_B_2_2.AddPoint(Punkt(3))
 
-            DetailView.CreateHeatBoundary(BoundaryType.inside, polyline_B_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.Boundary, polyline_B_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Innen 2 Rechts
             Dim polyline_B_2_3 As New Geo2D.Poly2
             polyline_B_2_3.AddPoint(Punkt(1))
             polyline_B_2_3.AddPoint(Punkt(37))
 
-            DetailView.CreateHeatBoundary(BoundaryType.inside, polyline_B_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(BoundaryType.Boundary, polyline_B_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert Abschnitt 
             Dim V2Z1, V2Z2 As Vector2
@@ -159,9 +159,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other value leaves CalculationType unchanged.
             Select Case Berechnungsart
                 Case 0, 1
-                    DetailView.CalculationType = eCalculationType.psiValue
+                    DetailView.CalculationType = eCalculationType.Energy
                 Case 2
-                    DetailView.CalculationType = eCalculationType.fRSI
+                    DetailView.CalculationType = eCalculationType.Energy_and_Mois
             End Select
             ' Dimension chains are only added for calculation types 0 and 1.
             If Berechnungsart >= 0 AndAlso Berechnungsart < 2 Then

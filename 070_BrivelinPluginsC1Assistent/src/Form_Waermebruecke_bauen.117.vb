@@ -54,14 +54,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_01.AddPoint(Punkt(6))
             PolyMauerwerk_01.AddPoint(Punkt(9))
             PolyMauerwerk_01.AddPoint(Punkt(3))
-            psiDetail.CreateHeatArea(PolyMauerwerk_01, AECMaterial_DD_Putz, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_01, AECMaterial_DD_Putz, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             Dim PolyMauerwerk_02 As New CyMath.Geo2D.Poly2
             PolyMauerwerk_02.AddPoint(Punkt(1))
             PolyMauerwerk_02.AddPoint(Punkt(2))
             PolyMauerwerk_02.AddPoint(Punkt(8))
             PolyMauerwerk_02.AddPoint(Punkt(5))
-            psiDetail.CreateHeatArea(PolyMauerwerk_02, AECMaterial_DD_Mauerwerk_01, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_02, AECMaterial_DD_Mauerwerk_01, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
 
             'Dämmung von Mauerwerk
             Daemmung_einfuegen(psiDetail, Punkt(1), Punkt(2), Punkt(5))
@@ -73,7 +73,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyStahlbeton.AddPoint(Punkt(8))
             PolyStahlbeton.AddPoint(Punkt(4))
             PolyStahlbeton.AddPoint(Punkt(9))
-            psiDetail.CreateHeatArea(PolyStahlbeton, AECMaterial_DD_Mauerwerk_02, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(PolyStahlbeton, AECMaterial_DD_Mauerwerk_02, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             'Dämmung von Fugenmörtel
             Daemmung_einfuegen(psiDetail, Punkt(8), Punkt(4), Punkt(10))
@@ -88,7 +88,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polystahlbeton_oben.AddPoint(Punkt(23))
             Polystahlbeton_oben.AddPoint(Punkt(24))
             Polystahlbeton_oben.AddPoint(Punkt(25))
-            psiDetail.CreateHeatArea(Polystahlbeton_oben, AECMaterial_DD_Hinterfuellung, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(Polystahlbeton_oben, AECMaterial_DD_Hinterfuellung, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             ' Waermefluss-Flaeche hinzufügen
             ' Polygon für das Mauerwerk (Vermauerungsverband) erzeugen
@@ -97,7 +97,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_unten_01.AddPoint(Punkt(37))
             PolyMauerwerk_unten_01.AddPoint(Punkt(38))
             PolyMauerwerk_unten_01.AddPoint(Punkt(35))
-            psiDetail.CreateHeatArea(PolyMauerwerk_unten_01, AECMaterial_DD_Stahlbeton, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_unten_01, AECMaterial_DD_Stahlbeton, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
 
             ' Mauerwerk (Stein)
             Dim PolyMauerwerk_unten_00 As New CyMath.Geo2D.Poly2
@@ -105,7 +105,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_unten_00.AddPoint(Punkt(41))
             PolyMauerwerk_unten_00.AddPoint(Punkt(42))
             PolyMauerwerk_unten_00.AddPoint(Punkt(43))
-            psiDetail.CreateHeatArea(PolyMauerwerk_unten_00, AECMaterial_DD_Waermedaemmung, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_unten_00, AECMaterial_DD_Waermedaemmung, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             ' Mauerwerk
             Dim PolyMauerwerk_Putz As New CyMath.Geo2D.Poly2
@@ -113,7 +113,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_Putz.AddPoint(Punkt(55))
             PolyMauerwerk_Putz.AddPoint(Punkt(53))
             PolyMauerwerk_Putz.AddPoint(Punkt(50))
-            psiDetail.CreateHeatArea(PolyMauerwerk_Putz, AECMaterial_DD_Raum_unsichtbar_Innen, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_Putz, AECMaterial_DD_Raum_unsichtbar_Innen, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             'Dämmung oberen Fensterbrett
             Daemmung_einfuegen(psiDetail, Punkt(54), Punkt(50), Punkt(55), Punkt(53))
@@ -124,7 +124,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_Polystyrol.AddPoint(Punkt(55))
             PolyMauerwerk_Polystyrol.AddPoint(Punkt(52))
             PolyMauerwerk_Polystyrol.AddPoint(Punkt(51))
-            psiDetail.CreateHeatArea(PolyMauerwerk_Polystyrol, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_Polystyrol, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             'Dämmung unteren Fensterbrett
             Daemmung_einfuegen(psiDetail, Punkt(54), Punkt(51), Punkt(55), Punkt(52))
@@ -135,7 +135,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk_unten_02.AddPoint(Punkt(67))
             PolyMauerwerk_unten_02.AddPoint(Punkt(68))
             PolyMauerwerk_unten_02.AddPoint(Punkt(65))
-            psiDetail.CreateHeatArea(PolyMauerwerk_unten_02, AECMaterial_DD_Luftschicht, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(PolyMauerwerk_unten_02, AECMaterial_DD_Luftschicht, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
 
             ' oberes Fensterbrett
             Dim PolyFensterbrett_oben As New CyMath.Geo2D.Poly2
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyFensterbrett_oben.AddPoint(Punkt(71))
             PolyFensterbrett_oben.AddPoint(Punkt(72))
             PolyFensterbrett_oben.AddPoint(Punkt(73))
-            psiDetail.CreateHeatArea(PolyFensterbrett_oben, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(PolyFensterbrett_oben, AECMaterial_DD_Fussboden, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             ' Kernpunkte für Bilaterales-Obejekt
             Daemmung_einfuegen(psiDetail, Punkt(72), Punkt(73), Punkt(71), Punkt(70))
@@ -154,19 +154,19 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRBAussen_1.AddPoint(Punkt(71))
             PolyRBAussen_1.AddPoint(Punkt(70))
             PolyRBAussen_1.AddPoint(Punkt(67))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, PolyRBAussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtAussen, PolyRBAussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Polygon fuer den Waermefluss-Rand
             Dim PolyRBInnen_1 As New CyMath.Geo2D.Poly2
             PolyRBInnen_1.AddPoint(Punkt(24))
             PolyRBInnen_1.AddPoint(Punkt(25))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, PolyRBInnen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' Polygon fuer den Waermefluss-Rand
             Dim PolyRBInnen_2 As New CyMath.Geo2D.Poly2
             PolyRBInnen_2.AddPoint(Punkt(1))
             PolyRBInnen_2.AddPoint(Punkt(3))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, PolyRBInnen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Neu 15.06.2012
             ' Polygon fuer den Waermefluss-Rand
@@ -175,7 +175,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' changing those values changes both edges.
             PolyRBInnen_3.AddPoint(Punkt(1))
             PolyRBInnen_3.AddPoint(Punkt(37))
-            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, PolyRBInnen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.tbtRichtungsunabhaengig, PolyRBInnen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Berechnungsart festlegen
             ' 0= kurz mit Uebergangswiderstaenden
@@ -206,9 +206,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
 
                 Case 2
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.tct_LongDetailed
                 Case 0, 1
-                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    psiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.tct_ShortWithTwoUValue3D
 
             End Select
 

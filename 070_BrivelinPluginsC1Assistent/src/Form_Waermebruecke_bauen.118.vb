@@ -59,42 +59,42 @@ Partial Public Class Form_Waermebruecke_bauen
             Area_Mauerwerk.AddPoint(Punkt(3))
             Area_Mauerwerk.AddPoint(Punkt(4))
             Area_Mauerwerk.AddPoint(Punkt(5))
-            psiElement.CreateHeatArea(Area_Mauerwerk, MaterialPutz, False, eMeshDensity.gross, False)
+            psiElement.CreateHeatArea(Area_Mauerwerk, MaterialPutz, False, eMeshDensity.maWeite, False)
             'PUTZ
             Dim Area_Putz_1 As New Poly2
             Area_Putz_1.AddPoint(Punkt(10))
             Area_Putz_1.AddPoint(Punkt(11))
             Area_Putz_1.AddPoint(Punkt(12))
             Area_Putz_1.AddPoint(Punkt(13))
-            psiElement.CreateHeatArea(Area_Putz_1, MaterialDaemmung, False, eMeshDensity.middle, False)
+            psiElement.CreateHeatArea(Area_Putz_1, MaterialDaemmung, False, eMeshDensity.maMittel, False)
             'MAUERWERK
             Dim Area_Mauerwerk_2 As New Poly2
             Area_Mauerwerk_2.AddPoint(Punkt(30))
             Area_Mauerwerk_2.AddPoint(Punkt(31))
             Area_Mauerwerk_2.AddPoint(Punkt(32))
             Area_Mauerwerk_2.AddPoint(Punkt(33))
-            psiElement.CreateHeatArea(Area_Mauerwerk_2, MaterialMauerwerk, False, eMeshDensity.gross, False)
+            psiElement.CreateHeatArea(Area_Mauerwerk_2, MaterialMauerwerk, False, eMeshDensity.maWeite, False)
             'PUTZ
             Dim Area_Putz_2 As New Poly2
             Area_Putz_2.AddPoint(Punkt(50))
             Area_Putz_2.AddPoint(Punkt(51))
             Area_Putz_2.AddPoint(Punkt(52))
             Area_Putz_2.AddPoint(Punkt(53))
-            psiElement.CreateHeatArea(Area_Putz_2, MaterialStoffPutz, False, eMeshDensity.middle, False)
+            psiElement.CreateHeatArea(Area_Putz_2, MaterialStoffPutz, False, eMeshDensity.maMittel, False)
             'LUFT
             Dim Area_Luft As New Poly2
             Area_Luft.AddPoint(Punkt(60))
             Area_Luft.AddPoint(Punkt(61))
             Area_Luft.AddPoint(Punkt(62))
             Area_Luft.AddPoint(Punkt(63))
-            psiElement.CreateHeatArea(Area_Luft, MaterialDaemmung_unsichtbar, False, eMeshDensity.tenuous, False)
+            psiElement.CreateHeatArea(Area_Luft, MaterialDaemmung_unsichtbar, False, eMeshDensity.maFein, False)
             'PUTZ
             Dim Area_Putz_3 As New Poly2
             Area_Putz_3.AddPoint(Punkt(70))
             Area_Putz_3.AddPoint(Punkt(71))
             Area_Putz_3.AddPoint(Punkt(72))
             Area_Putz_3.AddPoint(Punkt(73))
-            psiElement.CreateHeatArea(Area_Putz_3, MaterialDecke, False, eMeshDensity.middle, False)
+            psiElement.CreateHeatArea(Area_Putz_3, MaterialDecke, False, eMeshDensity.maMittel, False)
             Daemmung_einfuegen(psiElement, Punkt(71), Punkt(70), Punkt(72), Punkt(73))
             'DECKE
             Dim Area_Decke_2 As New Poly2
@@ -102,28 +102,28 @@ Partial Public Class Form_Waermebruecke_bauen
             Area_Decke_2.AddPoint(Punkt(81))
             Area_Decke_2.AddPoint(Punkt(82))
             Area_Decke_2.AddPoint(Punkt(83))
-            psiElement.CreateHeatArea(Area_Decke_2, MaterialDaemmung, False, eMeshDensity.tenuous, False)
+            psiElement.CreateHeatArea(Area_Decke_2, MaterialDaemmung, False, eMeshDensity.maFein, False)
             'LUFT
             Dim Area_Luft_2 As New Poly2
             Area_Luft_2.AddPoint(Punkt(90))
             Area_Luft_2.AddPoint(Punkt(91))
             Area_Luft_2.AddPoint(Punkt(92))
             Area_Luft_2.AddPoint(Punkt(93))
-            psiElement.CreateHeatArea(Area_Luft_2, MaterialMauerwerk_Oben_unsichtbar, False, eMeshDensity.gross, False)
+            psiElement.CreateHeatArea(Area_Luft_2, MaterialMauerwerk_Oben_unsichtbar, False, eMeshDensity.maWeite, False)
             'PUTZ
             Dim Area_Putz_4 As New Poly2
             Area_Putz_4.AddPoint(Punkt(100))
             Area_Putz_4.AddPoint(Punkt(101))
             Area_Putz_4.AddPoint(Punkt(102))
             Area_Putz_4.AddPoint(Punkt(103))
-            psiElement.CreateHeatArea(Area_Putz_4, MaterialDaemmung, False, eMeshDensity.tenuous, False)
+            psiElement.CreateHeatArea(Area_Putz_4, MaterialDaemmung, False, eMeshDensity.maFein, False)
             'LUFT unsichtbar
             Dim Area_Luft_unsichtbar_2 As New Poly2
             Area_Luft_unsichtbar_2.AddPoint(Punkt(110))
             Area_Luft_unsichtbar_2.AddPoint(Punkt(111))
             Area_Luft_unsichtbar_2.AddPoint(Punkt(112))
             Area_Luft_unsichtbar_2.AddPoint(Punkt(113))
-            psiElement.CreateHeatArea(Area_Luft_unsichtbar_2, MaterialMauerwerk_Unten_unsichtbar, False, eMeshDensity.tenuous, False)
+            psiElement.CreateHeatArea(Area_Luft_unsichtbar_2, MaterialMauerwerk_Unten_unsichtbar, False, eMeshDensity.maFein, False)
             Daemmung_einfuegen(psiElement, Punkt(110), Punkt(113), Punkt(111))
             'Definition weiterer Randbedingungen bzw. Probenummerierung
             'AussenBereich links
@@ -134,24 +134,24 @@ Partial Public Class Form_Waermebruecke_bauen
             Contour_RB_Innen_1.AddPoint(Punkt(31))
             Contour_RB_Innen_1.AddPoint(Punkt(30))
             Contour_RB_Innen_1.AddPoint(Punkt(92))
-            psiElement.CreateHeatBoundary(BoundaryType.inside, Contour_RB_Innen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.btConvectionVariable, Contour_RB_Innen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             'AussenBereich rechts
             Dim Contour_RB_Innen_2 As New Poly2
             Contour_RB_Innen_2.AddPoint(Punkt(92))
             Contour_RB_Innen_2.AddPoint(Punkt(93))
             Contour_RB_Innen_2.AddPoint(Punkt(72))
             Contour_RB_Innen_2.AddPoint(Punkt(73))
-            psiElement.CreateHeatBoundary(BoundaryType.inside, Contour_RB_Innen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.btConvectionVariable, Contour_RB_Innen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             'Innenbereich_oben
             Dim Contour_RB_Innen_3 As New Poly2
             Contour_RB_Innen_3.AddPoint(Punkt(0))
             Contour_RB_Innen_3.AddPoint(Punkt(1))
-            psiElement.CreateHeatBoundary(BoundaryType.inside, Contour_RB_Innen_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.btConvectionConstant, Contour_RB_Innen_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             'Innenbereich_links
             Dim Contour_RB_Innen_4 As New Poly2
             Contour_RB_Innen_4.AddPoint(Punkt(0))
             Contour_RB_Innen_4.AddPoint(Punkt(5))
-            psiElement.CreateHeatBoundary(BoundaryType.inside, Contour_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiElement.CreateHeatBoundary(BoundaryType.btConvectionConstant, Contour_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'U-WERT-bereiche
             Dim U_1_start, U_1_ende As Vector2
             U_1_start = Punkt(200)
@@ -164,9 +164,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any value other than 0, 1 or 2 leaves CalculationType as the view created it.
             Select Case Berechnungsart
                 Case 0, 1
-                    psiElement.CalculationType = eCalculationType.psiValue
+                    psiElement.CalculationType = eCalculationType.ctThermalWithRadiationThreshold
                 Case 2
-                    psiElement.CalculationType = eCalculationType.fRSI
+                    psiElement.CalculationType = eCalculationType.ctUwertWithRadiationThreshold
             End Select
             'Textbereich
             If Berechnungsart = 0 Or Berechnungsart = 1 Then

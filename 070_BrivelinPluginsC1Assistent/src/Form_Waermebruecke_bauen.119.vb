@@ -43,78 +43,78 @@ Partial Public Class Form_Waermebruecke_bauen
             R1.AddPoint(Punkt(3))
             R1.AddPoint(Punkt(4))
             R1.AddPoint(Punkt(5))
-            View_Psi.CreateHeatArea(R1, MatBeton, False, PsiTherm.eMeshDensity.gross, False)
+            View_Psi.CreateHeatArea(R1, MatBeton, False, PsiTherm.eMeshDensity.grob, False)
             Dim R2 As New Poly2
             R2.AddPoint(Punkt(10))
             R2.AddPoint(Punkt(11))
             R2.AddPoint(Punkt(12))
             R2.AddPoint(Punkt(13))
-            View_Psi.CreateHeatArea(R2, MatDaemmung, False, PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi.CreateHeatArea(R2, MatDaemmung, False, PsiTherm.eMeshDensity.fein, False)
             Dim R3 As New Poly2
             R3.AddPoint(Punkt(20))
             R3.AddPoint(Punkt(21))
             R3.AddPoint(Punkt(22))
             R3.AddPoint(Punkt(23))
-            View_Psi.CreateHeatArea(R3, MatDaemmung_2, False, PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi.CreateHeatArea(R3, MatDaemmung_2, False, PsiTherm.eMeshDensity.fein, False)
             Daemmung_einfuegen(View_Psi, Punkt(23), Punkt(20), Punkt(22))
             Dim R4 As New Poly2
             R4.AddPoint(Punkt(30))
             R4.AddPoint(Punkt(31))
             R4.AddPoint(Punkt(32))
             R4.AddPoint(Punkt(33))
-            View_Psi.CreateHeatArea(R4, MatAdapter, False, PsiTherm.eMeshDensity.gross, False)
+            View_Psi.CreateHeatArea(R4, MatAdapter, False, PsiTherm.eMeshDensity.grob, False)
             Dim R6 As New Poly2
             R6.AddPoint(Punkt(50))
             R6.AddPoint(Punkt(51))
             R6.AddPoint(Punkt(52))
             R6.AddPoint(Punkt(53))
-            View_Psi.CreateHeatArea(R6, MatDaemmung_3, False, PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi.CreateHeatArea(R6, MatDaemmung_3, False, PsiTherm.eMeshDensity.fein, False)
             Dim R5 As New Poly2
             R5.AddPoint(Punkt(60))
             R5.AddPoint(Punkt(61))
             R5.AddPoint(Punkt(62))
             R5.AddPoint(Punkt(63))
-            View_Psi.CreateHeatArea(R5, MatLuft_unsichtbar, False, PsiTherm.eMeshDensity.middle, False)
+            View_Psi.CreateHeatArea(R5, MatLuft_unsichtbar, False, PsiTherm.eMeshDensity.mittel, False)
             Dim R7 As New Poly2
             R7.AddPoint(Punkt(70))
             R7.AddPoint(Punkt(71))
             R7.AddPoint(Punkt(72))
             R7.AddPoint(Punkt(73))
-            View_Psi.CreateHeatArea(R7, MatDaemmung_AD, False, PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi.CreateHeatArea(R7, MatDaemmung_AD, False, PsiTherm.eMeshDensity.fein, False)
             Daemmung_einfuegen(View_Psi, Punkt(71), Punkt(70), Punkt(72), Punkt(73))
             Dim R8 As New Poly2
             R8.AddPoint(Punkt(80))
             R8.AddPoint(Punkt(81))
             R8.AddPoint(Punkt(82))
             R8.AddPoint(Punkt(83))
-            View_Psi.CreateHeatArea(R8, MatDaemmung, False, PsiTherm.eMeshDensity.middle, False)
+            View_Psi.CreateHeatArea(R8, MatDaemmung, False, PsiTherm.eMeshDensity.mittel, False)
             Dim R9 As New Poly2
             R9.AddPoint(Punkt(90))
             R9.AddPoint(Punkt(91))
             R9.AddPoint(Punkt(92))
             R9.AddPoint(Punkt(93))
-            View_Psi.CreateHeatArea(R9, MatDaemmung_unsichtbar, False, PsiTherm.eMeshDensity.gross, False)
+            View_Psi.CreateHeatArea(R9, MatDaemmung_unsichtbar, False, PsiTherm.eMeshDensity.grob, False)
 
             Dim R13 As New Poly2
             R13.AddPoint(Punkt(32))
             R13.AddPoint(Punkt(31))
             R13.AddPoint(Punkt(30))
             R13.AddPoint(Punkt(92))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.adiabat, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             Dim R14 As New Poly2
             R14.AddPoint(Punkt(92))
             R14.AddPoint(Punkt(93))
             R14.AddPoint(Punkt(72))
             R14.AddPoint(Punkt(73))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.adiabat, R14, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, R14, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             Dim R10 As New Poly2
             R10.AddPoint(Punkt(0))
             R10.AddPoint(Punkt(1))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R10, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.MeanRadiantTemperature, R10, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             Dim R11 As New Poly2
             R11.AddPoint(Punkt(0))
             R11.AddPoint(Punkt(5))
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R11, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.MeanRadiantTemperature, R11, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             View_Psi.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)
             View_Psi.CreateUValueSection(Punkt(202), Punkt(203), "U2", Wirkungslaenge(2), 1)
@@ -124,9 +124,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Values other than 0, 1 and 2 leave CalculationType unchanged. The dimension
                 ' chains below are drawn only for 0 and 1, so method 2 gets no AAW/AD chains.
                 Case Is = 0, 1
-                    View_Psi.CalculationType = PsiTherm.eCalculationType.psiValue
+                    View_Psi.CalculationType = PsiTherm.eCalculationType.PsiNach14683
                 Case Is = 2
-                    View_Psi.CalculationType = PsiTherm.eCalculationType.fRSI
+                    View_Psi.CalculationType = PsiTherm.eCalculationType.PsiKlassisch
             End Select
 
             ' Mess- und Beschriftungstext
@@ -369,7 +369,7 @@ Partial Public Class Form_Waermebruecke_bauen
             R1.AddPoint(Punkt(4))
             R1.AddPoint(Punkt(5))
             R1.AddPoint(Punkt(6))
-            View_Psi.CreateHeatArea(R1, MatMauerwerk_WI, False, PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi.CreateHeatArea(R1, MatMauerwerk_WI, False, PsiTherm.eMeshDensity.fein, False)
             Dim R2 As New Poly2
             R2.AddPoint(Punkt(10))
             R2.AddPoint(Punkt(11))
@@ -377,7 +377,7 @@ Partial Public Class Form_Waermebruecke_bauen
             R2.AddPoint(Punkt(13))
             R2.AddPoint(Punkt(14))
             R2.AddPoint(Punkt(15))
-            View_Psi.CreateHeatArea(R2, MatPutz_WI, False, PsiTherm.eMeshDensity.gross, False)
+            View_Psi.CreateHeatArea(R2, MatPutz_WI, False, PsiTherm.eMeshDensity.grob, False)
             Dim R3 As New Poly2
             R3.AddPoint(Punkt(20))
             R3.AddPoint(Punkt(21))
@@ -385,7 +385,7 @@ Partial Public Class Form_Waermebruecke_bauen
             R3.AddPoint(Punkt(23))
             R3.AddPoint(Punkt(24))
             R3.AddPoint(Punkt(25))
-            View_Psi.CreateHeatArea(R3, MatMauerwerk_WI_2, False, PsiTherm.eMeshDensity.middle, False)
+            View_Psi.CreateHeatArea(R3, MatMauerwerk_WI_2, False, PsiTherm.eMeshDensity.mittel, False)
             ' Dämmstreifen einfügen
             Daemmung_einfuegen(View_Psi, Punkt(24), Punkt(25), Punkt(23))
             Daemmung_einfuegen(View_Psi, Punkt(21), Punkt(22), Punkt(20))
@@ -396,19 +396,19 @@ Partial Public Class Form_Waermebruecke_bauen
             R4.AddPoint(Punkt(33))
             R4.AddPoint(Punkt(34))
             R4.AddPoint(Punkt(35))
-            View_Psi.CreateHeatArea(R4, MatPutz_WI_2, False, PsiTherm.eMeshDensity.gross, False)
+            View_Psi.CreateHeatArea(R4, MatPutz_WI_2, False, PsiTherm.eMeshDensity.grob, False)
             Dim R5 As New Poly2
             R5.AddPoint(Punkt(40))
             R5.AddPoint(Punkt(41))
             R5.AddPoint(Punkt(42))
             R5.AddPoint(Punkt(43))
-            View_Psi.CreateHeatArea(R5, MatFenster, False, PsiTherm.eMeshDensity.middle, True)
+            View_Psi.CreateHeatArea(R5, MatFenster, False, PsiTherm.eMeshDensity.mittel, True)
             Dim R6 As New Poly2
             R6.AddPoint(Punkt(40))
             R6.AddPoint(Punkt(41))
             R6.AddPoint(Punkt(45))
             R6.AddPoint(Punkt(44))
-            View_Psi.CreateHeatArea(R6, MatLuft_unsichtbar, False, PsiTherm.eMeshDensity.middle, False)
+            View_Psi.CreateHeatArea(R6, MatLuft_unsichtbar, False, PsiTherm.eMeshDensity.mittel, False)
             ' Dämmstreifen einfügen
             Daemmung_einfuegen(View_Psi, Punkt(40), Punkt(41), Punkt(45))
             Dim R7 As New Poly2
@@ -418,7 +418,7 @@ Partial Public Class Form_Waermebruecke_bauen
             R7.AddPoint(Punkt(53))
             R7.AddPoint(Punkt(54))
             R7.AddPoint(Punkt(55))
-            View_Psi.CreateHeatArea(R7, MatLuft, True, PsiTherm.eMeshDensity.tenuous, True)
+            View_Psi.CreateHeatArea(R7, MatLuft, True, PsiTherm.eMeshDensity.fein, True)
             Dim R8 As New Poly2
             R8.AddPoint(Punkt(60))
             R8.AddPoint(Punkt(61))
@@ -426,7 +426,7 @@ Partial Public Class Form_Waermebruecke_bauen
             R8.AddPoint(Punkt(63))
             R8.AddPoint(Punkt(64))
             R8.AddPoint(Punkt(65))
-            View_Psi.CreateHeatArea(R8, MatLuft, True, PsiTherm.eMeshDensity.tenuous, True)
+            View_Psi.CreateHeatArea(R8, MatLuft, True, PsiTherm.eMeshDensity.fein, True)
             Dim R13 As New Poly2
             R13.AddPoint(Punkt(2))
             R13.AddPoint(Punkt(1))
@@ -434,14 +434,14 @@ Partial Public Class Form_Waermebruecke_bauen
             R13.AddPoint(Punkt(42))
             ' The boundary runs along the top of the wall to point 6, then along the top edge of
             ' the window to the end of the strip.
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.adiabat, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, R13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             Dim R10 As New Poly2
             R10.AddPoint(Punkt(33))
             R10.AddPoint(Punkt(32))
             R10.AddPoint(Punkt(31))
             R10.AddPoint(Punkt(43))
             ' The boundary runs along the bottom of layer 4 and up to the underside of the window.
-            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi.CreateHeatBoundary(PsiTherm.BoundaryType.MeanRadiantTemperature, R10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             View_Psi.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)
             View_Psi.CreateUValueSection(Punkt(202), Punkt(203), "U2", Wirkungslaenge(2), 1)
@@ -451,9 +451,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Any other value leaves CalculationType unchanged. The AAW and AW chains below
                 ' are likewise drawn only for methods 0 and 1.
                 Case Is = 0, 1
-                    View_Psi.CalculationType = PsiTherm.eCalculationType.psiValue
+                    View_Psi.CalculationType = PsiTherm.eCalculationType.PsiNach14683
                 Case Is = 2
-                    View_Psi.CalculationType = PsiTherm.eCalculationType.fRSI
+                    View_Psi.CalculationType = PsiTherm.eCalculationType.PsiKlassisch
             End Select
 
             ' Mess- und Beschriftungstext

@@ -33,7 +33,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2d.AddPoint(Punkt(6))
             p2d.AddPoint(Punkt(5))
             Dim mat As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.gross, False)
+            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eCoarse, False)
 
             p2d = New Poly2()
             p2d.AddPoint(Punkt(2))
@@ -41,7 +41,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2d.AddPoint(Punkt(7))
             p2d.AddPoint(Punkt(6))
             mat = Auswahl_Material(2).AecMaterial
-            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
             p2d = New Poly2()
             p2d.AddPoint(Punkt(3))
@@ -49,14 +49,14 @@ Partial Public Class Form_Waermebruecke_bauen
             p2d.AddPoint(Punkt(10))
             p2d.AddPoint(Punkt(8))
             mat = Auswahl_Material(3).AecMaterial
-            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
             p2d = New Poly2()
             p2d.AddPoint(Punkt(8))
             p2d.AddPoint(Punkt(9))
             p2d.AddPoint(Punkt(10))
             mat = Auswahl_Material(6).AecMaterial
-            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
             ' In variants 0 and 1 the areas with the True flag use Auswahl_Material(0). Variant 2
             ' uses no index-0 area and fills the same outline with Auswahl_Material(7) instead.
@@ -68,7 +68,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(12))
                     p2d.AddPoint(Punkt(5))
                     mat = Auswahl_Material(6).AecMaterial
-                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(5))
@@ -76,7 +76,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(16))
                     p2d.AddPoint(Punkt(17))
                     mat = Auswahl_Material(0).AecMaterial
-                    _iTherm.CreateHeatArea(p2d, mat, True, psitherm.eMeshDensity.middle, False)
+                    _iTherm.CreateHeatArea(p2d, mat, True, psitherm.eMeshDensity.eMedium, False)
 
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(10))
@@ -84,7 +84,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(13))
                     p2d.AddPoint(Punkt(12))
                     mat = Auswahl_Material(6).AecMaterial
-                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(12))
@@ -92,7 +92,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(15))
                     p2d.AddPoint(Punkt(14))
                     mat = Auswahl_Material(0).AecMaterial
-                    _iTherm.CreateHeatArea(p2d, mat, True, psitherm.eMeshDensity.middle, False)
+                    _iTherm.CreateHeatArea(p2d, mat, True, psitherm.eMeshDensity.eMedium, False)
 
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(20))
@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     mat = Auswahl_Material(0).AecMaterial
                     ' This eight-corner outline closes off the lower region and gets the fine
                     ' mesh. The distant wall area above is meshed coarse.
-                    _iTherm.CreateHeatArea(p2d, mat, True, psitherm.eMeshDensity.tenuous, False)
+                    _iTherm.CreateHeatArea(p2d, mat, True, psitherm.eMeshDensity.eFine, False)
                 Case 2
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(7))
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(16))
                     p2d.AddPoint(Punkt(17))
                     mat = Auswahl_Material(6).AecMaterial
-                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(10))
@@ -122,7 +122,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(15))
                     p2d.AddPoint(Punkt(14))
                     mat = Auswahl_Material(6).AecMaterial
-                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(21))
@@ -134,7 +134,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(15))
                     p2d.AddPoint(Punkt(11))
                     mat = Auswahl_Material(7).AecMaterial
-                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.tenuous, False)
+                    _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eFine, False)
             End Select
 
             p2d = New Poly2()
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2d.AddPoint(Punkt(29))
             p2d.AddPoint(Punkt(28))
             mat = Auswahl_Material(5).AecMaterial
-            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.gross, False)
+            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eCoarse, False)
 
             p2d = New Poly2()
             p2d.AddPoint(Punkt(28))
@@ -151,7 +151,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2d.AddPoint(Punkt(17))
             p2d.AddPoint(Punkt(30))
             mat = Auswahl_Material(5).AecMaterial
-            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
             p2d = New Poly2()
             p2d.AddPoint(Punkt(27))
@@ -159,7 +159,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2d.AddPoint(Punkt(30))
             p2d.AddPoint(Punkt(31))
             mat = Auswahl_Material(4).AecMaterial
-            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.middle, False)
+            _iTherm.CreateHeatArea(p2d, mat, False, psitherm.eMeshDensity.eMedium, False)
 
             ' Boundary segments follow the outer edges of the areas above. The exterior edge from
             ' 4 to 21 continues as a soil edge from 21 to 11 in variant 0. In variant 2 the
@@ -171,26 +171,26 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(21))
                     ' Every boundary takes its values in the same order: colour, text, Psi
                     ' temperature, Psi Rs, f temperature, f Rs.
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.outside, p2d, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.Exterior, p2d, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(21))
                     p2d.AddPoint(Punkt(11))
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.earth, p2d, RB_Erdreich_2_Farbe, RB_Erdreich_2_Text, RB_Erdreich_2_Psi_Temp, RB_Erdreich_2_Psi_Rs, RB_Erdreich_2_f_Temp, RB_Erdreich_2_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.ExtLand, p2d, RB_Erdreich_2_Farbe, RB_Erdreich_2_Text, RB_Erdreich_2_Psi_Temp, RB_Erdreich_2_Psi_Rs, RB_Erdreich_2_f_Temp, RB_Erdreich_2_f_Rs)
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(1))
                     p2d.AddPoint(Punkt(26))
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.inside, p2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.Interior, p2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(26))
                     p2d.AddPoint(Punkt(31))
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.inside, p2d, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.Interior, p2d, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(11))
                     p2d.AddPoint(Punkt(13))
                     p2d.AddPoint(Punkt(5))
                     p2d.AddPoint(Punkt(17))
 
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.earth, p2d, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.ExtLand, p2d, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
                     ' Each U-value section takes its width from Wirkungslaenge at the index named
                     ' in its label.
@@ -203,26 +203,26 @@ Partial Public Class Form_Waermebruecke_bauen
                     p2d.AddPoint(Punkt(4))
                     p2d.AddPoint(Punkt(21))
                     p2d.AddPoint(Punkt(20))
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.outside, p2d, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.Exterior, p2d, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(1))
                     p2d.AddPoint(Punkt(26))
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.inside, p2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.Interior, p2d, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(26))
                     p2d.AddPoint(Punkt(31))
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.inside, p2d, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.Interior, p2d, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
                     p2d = New Poly2()
                     p2d.AddPoint(Punkt(24))
                     p2d.AddPoint(Punkt(25))
-                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.earth, p2d, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                    _iTherm.CreateHeatBoundary(psitherm.BoundaryType.ExtLand, p2d, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
             End Select
 
             ' Variants 0 and 1 calculate temperatures, and variant 2 calculates fRsi. A new
             ' variant needs a case here as well as in the two blocks above.
             Select Case Art
                 Case 0, 1
-                    _iTherm.CalculationType = psitherm.eCalculationType.psiValue
+                    _iTherm.CalculationType = psitherm.eCalculationType.Temperatur
                 Case 2
                     _iTherm.CalculationType = psitherm.eCalculationType.fRsi
             End Select

@@ -249,7 +249,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_1.AddPoint(Punkt(4))
             Polygon_1.AddPoint(Punkt(5))
             Polygon_1.AddPoint(Punkt(6))
-            detail.CreateHeatArea(Polygon_1, Material(1), False, eMeshDensity.tenuous, False)
+            detail.CreateHeatArea(Polygon_1, Material(1), False, eMeshDensity.Fine, False)
 
             'Bereich 2 mit Materialstärke MATERIAL1
             Dim Polygon_2 As New Poly2
@@ -257,7 +257,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_2.AddPoint(Punkt(11))
             Polygon_2.AddPoint(Punkt(12))
             Polygon_2.AddPoint(Punkt(13))
-            detail.CreateHeatArea(Polygon_2, Material(1), False, eMeshDensity.tenuous, False)
+            detail.CreateHeatArea(Polygon_2, Material(1), False, eMeshDensity.Fine, False)
 
             'Bereich 3 mit Materialstärke MATERIAL2
             Dim Polygon_3 As New Poly2
@@ -267,7 +267,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_3.AddPoint(Punkt(23))
             Polygon_3.AddPoint(Punkt(24))
             Polygon_3.AddPoint(Punkt(25))
-            detail.CreateHeatArea(Polygon_3, Material(2), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_3, Material(2), False, eMeshDensity.VeryCoarse, False)
 
             'Bereich 4 mit Materialstärke MATERIAL2
             Dim Polygon_4 As New Poly2
@@ -275,7 +275,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_4.AddPoint(Punkt(31))
             Polygon_4.AddPoint(Punkt(32))
             Polygon_4.AddPoint(Punkt(33))
-            detail.CreateHeatArea(Polygon_4, Material(2), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_4, Material(2), False, eMeshDensity.VeryCoarse, False)
 
             'Bereich 5 mit Materialstärke MATERIAL3
             Dim Polygon_5 As New Poly2
@@ -286,7 +286,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_5.AddPoint(Punkt(45))
             Polygon_5.AddPoint(Punkt(44))
             Polygon_5.AddPoint(Punkt(43))
-            detail.CreateHeatArea(Polygon_5, Material(3), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_5, Material(3), False, eMeshDensity.Coarse, False)
 
             'Dämmung innen 1
             Daemmung_einfuegen(detail, Punkt(40), Punkt(43), Punkt(41))
@@ -301,7 +301,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_6.AddPoint(Punkt(61))
             Polygon_6.AddPoint(Punkt(62))
             Polygon_6.AddPoint(Punkt(63))
-            detail.CreateHeatArea(Polygon_6, Material(3), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_6, Material(3), False, eMeshDensity.Coarse, False)
 
             'Dämmung innen Sturz
             Daemmung_einfuegen(detail, Punkt(60), Punkt(63), Punkt(61))
@@ -312,7 +312,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_7.AddPoint(Punkt(51))
             Polygon_7.AddPoint(Punkt(52))
             Polygon_7.AddPoint(Punkt(53))
-            detail.CreateHeatArea(Polygon_7, Material_unsichtbar(3), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_7, Material_unsichtbar(3), False, eMeshDensity.VeryCoarse, False)
 
             'Dämmung innen Fenster
             Daemmung_einfuegen(detail, Punkt(50), Punkt(51), Punkt(53), Punkt(52))
@@ -323,7 +323,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_8.AddPoint(Punkt(81))
             Polygon_8.AddPoint(Punkt(82))
             Polygon_8.AddPoint(Punkt(83))
-            detail.CreateHeatArea(Polygon_8, Material_unsichtbar(3), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_8, Material_unsichtbar(3), False, eMeshDensity.VeryCoarse, False)
 
             'Dämmung innen Attika
             Daemmung_einfuegen(detail, Punkt(83), Punkt(82), Punkt(80), Punkt(81))
@@ -334,7 +334,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_9.AddPoint(Punkt(71))
             Polygon_9.AddPoint(Punkt(72))
             Polygon_9.AddPoint(Punkt(73))
-            detail.CreateHeatArea(Polygon_9, Material(5), False, eMeshDensity.gross, True)
+            detail.CreateHeatArea(Polygon_9, Material(5), False, eMeshDensity.Coarse, True)
 
             'Bereich 10 mit Materialstärke MATERIAL4
             Dim Polygon_10 As New Poly2
@@ -344,7 +344,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_10.AddPoint(Punkt(93))
             Polygon_10.AddPoint(Punkt(94))
             Polygon_10.AddPoint(Punkt(95))
-            detail.CreateHeatArea(Polygon_10, Material(4), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_10, Material(4), False, eMeshDensity.VeryCoarse, False)
 
             'Bereich 11 mit Materialstärke MATERIAL4
             Dim Polygon_11 As New Poly2
@@ -354,7 +354,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_11.AddPoint(Punkt(103))
             Polygon_11.AddPoint(Punkt(104))
             Polygon_11.AddPoint(Punkt(105))
-            detail.CreateHeatArea(Polygon_11, Material(4), False, eMeshDensity.gross, False)
+            detail.CreateHeatArea(Polygon_11, Material(4), False, eMeshDensity.VeryCoarse, False)
 
 
             '**********************************
@@ -384,7 +384,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abmessung_poly_innen.AddPoint(Punkt(101))
             Abmessung_poly_innen.AddPoint(Punkt(102))
 
-            detail.CreateHeatBoundary(BoundaryType.inside, Abmessung_poly_innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detail.CreateHeatBoundary(BoundaryType.Internal, Abmessung_poly_innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '**********************************
             ' U-Wert-Rechtecke
@@ -397,9 +397,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart auswählen
             Select Case Auswahl
                 Case 0, 1
-                    detail.CalculationType = eCalculationType.psiValue
+                    detail.CalculationType = eCalculationType.Temperature
                 Case 2
-                    detail.CalculationType = eCalculationType.fRSI
+                    detail.CalculationType = eCalculationType.THI_Value
             End Select
 
             'Maßkette

@@ -170,7 +170,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(9))
                 .AddPoint(Punkt(3))
             End With
-            detail.CreateHeatArea(Poly2_Material_1, Material_1, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            detail.CreateHeatArea(Poly2_Material_1, Material_1, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             Dim Poly2_Material_2 As New CyMath.Geo2D.Poly2
             With Poly2_Material_2
@@ -179,7 +179,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(8))
                 .AddPoint(Punkt(5))
             End With
-            detail.CreateHeatArea(Poly2_Material_2, Material_2, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            detail.CreateHeatArea(Poly2_Material_2, Material_2, False, PlugIns.PsiTherm.eMeshDensity.Sparse, False)
             Daemmung_einfuegen(detail, Punkt(1), Punkt(2), Punkt(5))
 
             Dim Poly2_Material_3 As New CyMath.Geo2D.Poly2
@@ -189,7 +189,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(4))
                 .AddPoint(Punkt(9))
             End With
-            detail.CreateHeatArea(Poly2_Material_3, Material_3, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            detail.CreateHeatArea(Poly2_Material_3, Material_3, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
             Daemmung_einfuegen(detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(detail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -201,7 +201,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(54))
                 .AddPoint(Punkt(55))
             End With
-            detail.CreateHeatArea(Poly2_Material_4, Material_4, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            detail.CreateHeatArea(Poly2_Material_4, Material_4, False, PlugIns.PsiTherm.eMeshDensity.Dense, False)
 
             Dim Poly2_Material_9 As New CyMath.Geo2D.Poly2
             With Poly2_Material_9
@@ -214,7 +214,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(59))
             End With
             ' Only the ground area passes True as the third argument.
-            detail.CreateHeatArea(Poly2_Material_9, Material_9, True, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            detail.CreateHeatArea(Poly2_Material_9, Material_9, True, PlugIns.PsiTherm.eMeshDensity.Dense, False)
 
             Dim Poly2_Material_5 As New CyMath.Geo2D.Poly2
             With Poly2_Material_5
@@ -223,7 +223,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(32))
                 .AddPoint(Punkt(33))
             End With
-            detail.CreateHeatArea(Poly2_Material_5, Material_5, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            detail.CreateHeatArea(Poly2_Material_5, Material_5, False, PlugIns.PsiTherm.eMeshDensity.Sparse, False)
 
             Dim Poly2_Material_7 As New CyMath.Geo2D.Poly2
             With Poly2_Material_7
@@ -232,7 +232,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(37))
                 .AddPoint(Punkt(38))
             End With
-            detail.CreateHeatArea(Poly2_Material_7, Material_7, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            detail.CreateHeatArea(Poly2_Material_7, Material_7, False, PlugIns.PsiTherm.eMeshDensity.Sparse, False)
 
             Dim Poly2_Material_6 As New CyMath.Geo2D.Poly2
             With Poly2_Material_6
@@ -241,7 +241,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(22))
                 .AddPoint(Punkt(23))
             End With
-            detail.CreateHeatArea(Poly2_Material_6, Material_8, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            detail.CreateHeatArea(Poly2_Material_6, Material_8, False, PlugIns.PsiTherm.eMeshDensity.Dense, False)
 
             Dim Poly2_Material_8 As New CyMath.Geo2D.Poly2
             With Poly2_Material_8
@@ -250,7 +250,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(42))
                 .AddPoint(Punkt(43))
             End With
-            detail.CreateHeatArea(Poly2_Material_8, Material_6, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            detail.CreateHeatArea(Poly2_Material_8, Material_6, False, PlugIns.PsiTherm.eMeshDensity.Dense, False)
             Daemmung_einfuegen(detail, Punkt(40), Punkt(43), Punkt(41))
 
             '****************************************************' 
@@ -264,21 +264,21 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             ' The exterior boundary follows the chamfer at the corner and then the outer wall face
             ' up to the top edge.
-            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, Poly2_Boundary_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Adiabatic_Exterior, Poly2_Boundary_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Poly2_Boundary_2 As New CyMath.Geo2D.Poly2
             With Poly2_Boundary_2
                 .AddPoint(Punkt(38))
                 .AddPoint(Punkt(1))
             End With
-            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, Poly2_Boundary_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Adiabatic_Interior, Poly2_Boundary_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly2_Boundary_3 As New CyMath.Geo2D.Poly2
             With Poly2_Boundary_3
                 .AddPoint(Punkt(1))
                 .AddPoint(Punkt(3))
             End With
-            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, Poly2_Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Adiabatic_Interior, Poly2_Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Poly2_Boundary_4 As New CyMath.Geo2D.Poly2
             With Poly2_Boundary_4
@@ -289,7 +289,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             ' The contact boundary runs along the bottom of the ground area and the underside of
             ' layer 2 out to the floor end.
-            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.earth, Poly2_Boundary_4, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            detail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Contact, Poly2_Boundary_4, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
             '****************************************************'
 
             detail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1)
@@ -298,9 +298,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart setzen
             Select Case Berechnungsart
                 Case 0, 1
-                    detail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    detail.CalculationType = PlugIns.PsiTherm.eCalculationType.Temperature
                 Case 2
-                    detail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    detail.CalculationType = PlugIns.PsiTherm.eCalculationType.PsiSL
             End Select
 
 

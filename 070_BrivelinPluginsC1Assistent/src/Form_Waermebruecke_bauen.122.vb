@@ -206,14 +206,14 @@ Partial Public Class Form_Waermebruecke_bauen
             a1.AddPoint(Punkt(6))
             a1.AddPoint(Punkt(9))
             a1.AddPoint(Punkt(3))
-            detailElement.CreateHeatArea(a1, testMaterial, False, eMeshDensity.tenuous, False)
+            detailElement.CreateHeatArea(a1, testMaterial, False, eMeshDensity.Fine, False)
 
             Dim a2 As New Poly2
             a2.AddPoint(Punkt(1))
             a2.AddPoint(Punkt(2))
             a2.AddPoint(Punkt(8))
             a2.AddPoint(Punkt(5))
-            detailElement.CreateHeatArea(a2, estrich, False, eMeshDensity.middle, False)
+            detailElement.CreateHeatArea(a2, estrich, False, eMeshDensity.Medium, False)
             Daemmung_einfuegen(detailElement, Punkt(1), Punkt(2), Punkt(5))
 
             Dim a3 As New Poly2
@@ -221,7 +221,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a3.AddPoint(Punkt(8))
             a3.AddPoint(Punkt(4))
             a3.AddPoint(Punkt(9))
-            detailElement.CreateHeatArea(a3, stahlbeton, False, eMeshDensity.tenuous, False)
+            detailElement.CreateHeatArea(a3, stahlbeton, False, eMeshDensity.Fine, False)
             Daemmung_einfuegen(detailElement, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(detailElement, Punkt(7), Punkt(10), Punkt(9))
 
@@ -230,21 +230,21 @@ Partial Public Class Form_Waermebruecke_bauen
             a4.AddPoint(Punkt(12))
             a4.AddPoint(Punkt(13))
             a4.AddPoint(Punkt(14))
-            detailElement.CreateHeatArea(a4, daemmung, False, eMeshDensity.middle, False)
+            detailElement.CreateHeatArea(a4, daemmung, False, eMeshDensity.Medium, False)
 
             Dim a5 As New Poly2
             a5.AddPoint(Punkt(20))
             a5.AddPoint(Punkt(21))
             a5.AddPoint(Punkt(22))
             a5.AddPoint(Punkt(23))
-            detailElement.CreateHeatArea(a5, putz_innen, False, eMeshDensity.middle, False)
+            detailElement.CreateHeatArea(a5, putz_innen, False, eMeshDensity.Medium, False)
 
             Dim a6 As New Poly2
             a6.AddPoint(Punkt(30))
             a6.AddPoint(Punkt(31))
             a6.AddPoint(Punkt(32))
             a6.AddPoint(Punkt(33))
-            detailElement.CreateHeatArea(a6, mauerwerk_aussen, False, eMeshDensity.veryTenuous, False)
+            detailElement.CreateHeatArea(a6, mauerwerk_aussen, False, eMeshDensity.Maximum, False)
             Daemmung_einfuegen(detailElement, Punkt(30), Punkt(33), Punkt(31))
 
             Dim a7 As New Poly2
@@ -252,42 +252,42 @@ Partial Public Class Form_Waermebruecke_bauen
             a7.AddPoint(Punkt(41))
             a7.AddPoint(Punkt(42))
             a7.AddPoint(Punkt(43))
-            detailElement.CreateHeatArea(a7, beton, False, eMeshDensity.middle, False)
+            detailElement.CreateHeatArea(a7, beton, False, eMeshDensity.Medium, False)
 
             Dim a8 As New Poly2
             a8.AddPoint(Punkt(50))
             a8.AddPoint(Punkt(51))
             a8.AddPoint(Punkt(52))
             a8.AddPoint(Punkt(53))
-            detailElement.CreateHeatArea(a8, mauerwerk_innen, False, eMeshDensity.veryTenuous, False)
+            detailElement.CreateHeatArea(a8, mauerwerk_innen, False, eMeshDensity.Maximum, False)
 
             Dim a9 As New Poly2
             a9.AddPoint(Punkt(100))
             a9.AddPoint(Punkt(101))
             a9.AddPoint(Punkt(102))
             a9.AddPoint(Punkt(103))
-            detailElement.CreateHeatArea(a9, putz_aussen, False, eMeshDensity.veryTenuous, False)
+            detailElement.CreateHeatArea(a9, putz_aussen, False, eMeshDensity.Maximum, False)
 
             Dim a10 As New Poly2
             a10.AddPoint(Punkt(110))
             a10.AddPoint(Punkt(111))
             a10.AddPoint(Punkt(112))
             a10.AddPoint(Punkt(113))
-            detailElement.CreateHeatArea(a10, mauerwerk_innen, False, eMeshDensity.tenuous, False)
+            detailElement.CreateHeatArea(a10, mauerwerk_innen, False, eMeshDensity.Fine, False)
 
             Dim a11 As New Poly2
             a11.AddPoint(Punkt(150))
             a11.AddPoint(Punkt(151))
             a11.AddPoint(Punkt(152))
             a11.AddPoint(Punkt(153))
-            detailElement.CreateHeatArea(a11, putz_innen, False, eMeshDensity.middle, False)
+            detailElement.CreateHeatArea(a11, putz_innen, False, eMeshDensity.Medium, False)
 
             Dim a12 As New Poly2
             a12.AddPoint(Punkt(160))
             a12.AddPoint(Punkt(161))
             a12.AddPoint(Punkt(162))
             a12.AddPoint(Punkt(163))
-            detailElement.CreateHeatArea(a12, mauerwerk_aussen, False, eMeshDensity.veryTenuous, False)
+            detailElement.CreateHeatArea(a12, mauerwerk_aussen, False, eMeshDensity.Maximum, False)
             Daemmung_einfuegen(detailElement, Punkt(160), Punkt(163), Punkt(161))
 
             Dim a13 As New Poly2
@@ -295,21 +295,21 @@ Partial Public Class Form_Waermebruecke_bauen
             a13.AddPoint(Punkt(171))
             a13.AddPoint(Punkt(172))
             a13.AddPoint(Punkt(173))
-            detailElement.CreateHeatArea(a13, beton, False, eMeshDensity.middle, False)
+            detailElement.CreateHeatArea(a13, beton, False, eMeshDensity.Medium, False)
 
             Dim a14 As New Poly2
             a14.AddPoint(Punkt(180))
             a14.AddPoint(Punkt(181))
             a14.AddPoint(Punkt(182))
             a14.AddPoint(Punkt(183))
-            detailElement.CreateHeatArea(a14, mauerwerk_innen, False, eMeshDensity.veryTenuous, False)
+            detailElement.CreateHeatArea(a14, mauerwerk_innen, False, eMeshDensity.Maximum, False)
 
             'Randbedingungen
             Dim a15 As New Poly2
             ' The outdoor boundary runs bottom to top along the outer face at x = -(d5+d6+d7+d8).
             a15.AddPoint(Punkt(182)) ' Aussenluft
             a15.AddPoint(Punkt(52))
-            detailElement.CreateHeatBoundary(BoundaryType.outside, a15, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.tmpClimate, a15, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim a16 As New Poly2
             ' Indoor boundaries run along the upper wall face down to Punkt(1), the floor top from
@@ -317,19 +317,19 @@ Partial Public Class Form_Waermebruecke_bauen
             ' and Punkt(150). The wall face beside the slab carries no boundary.
             a16.AddPoint(Punkt(23))
             a16.AddPoint(Punkt(1))
-            detailElement.CreateHeatBoundary(BoundaryType.inside, a16, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a16, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim a17 As New Poly2
             a17.AddPoint(Punkt(1))
             a17.AddPoint(Punkt(3))
-            detailElement.CreateHeatBoundary(BoundaryType.inside, a17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim a18 As New Poly2
             a18.AddPoint(Punkt(103))
             a18.AddPoint(Punkt(150))
-            detailElement.CreateHeatBoundary(BoundaryType.inside, a18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim a19 As New Poly2
             a19.AddPoint(Punkt(150))
             a19.AddPoint(Punkt(153))
-            detailElement.CreateHeatBoundary(BoundaryType.inside, a19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            detailElement.CreateHeatBoundary(BoundaryType.tmpInternal, a19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'U-Bereiche
             Dim b1 As Vector2 = Punkt(200)
@@ -340,10 +340,10 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case berechnugsart
                 ' Any other value leaves CalculationType as the view set it.
                 Case 0, 1
-                    detailElement.CalculationType = eCalculationType.psiValue
+                    detailElement.CalculationType = eCalculationType.InternalTemperature
 
                 Case 2
-                    detailElement.CalculationType = eCalculationType.fRSI
+                    detailElement.CalculationType = eCalculationType.SurfaceTemperature
 
             End Select
 

@@ -219,20 +219,20 @@ Partial Public Class Form_Waermebruecke_bauen
             Heizbereichspolygon.AddPoint(Punkt(3))                                 'a03
             ' Each zone passes its own mesh density (grob, mittel or fein). Changing one density
             ' affects only that zone's mesh.
-            view_psitherm.CreateHeatArea(Heizbereichspolygon, Material_Stahlbeton, False, PsiTherm.eMeshDensity.middle, False) 'a05
+            view_psitherm.CreateHeatArea(Heizbereichspolygon, Material_Stahlbeton, False, PsiTherm.eMeshDensity.mittel, False) 'a05
             Dim Heizbereichspolygon_180_Daemmung As New Poly2()                'a06
             Heizbereichspolygon_180_Daemmung.AddPoint(Punkt(1))                    'a06
             Heizbereichspolygon_180_Daemmung.AddPoint(Punkt(2))                    'a06
             Heizbereichspolygon_180_Daemmung.AddPoint(Punkt(8))                    'a06
             Heizbereichspolygon_180_Daemmung.AddPoint(Punkt(5))                    'a06
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Daemmung, Material_Daemmung, False, PsiTherm.eMeshDensity.gross, False) 'a06
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Daemmung, Material_Daemmung, False, PsiTherm.eMeshDensity.grob, False) 'a06
             Daemmung_einfuegen(view_psitherm, Punkt(1), Punkt(2), Punkt(5))     'a06
             Dim Heizbereichspolygon_180_Estrich As New Poly2()                 'a06
             Heizbereichspolygon_180_Estrich.AddPoint(Punkt(6))                     'a06
             Heizbereichspolygon_180_Estrich.AddPoint(Punkt(8))                     'a06
             Heizbereichspolygon_180_Estrich.AddPoint(Punkt(4))                     'a06
             Heizbereichspolygon_180_Estrich.AddPoint(Punkt(9))                     'a06
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Estrich, Material_Estrich, False, PsiTherm.eMeshDensity.middle, False) 'a06
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Estrich, Material_Estrich, False, PsiTherm.eMeshDensity.mittel, False) 'a06
             Daemmung_einfuegen(view_psitherm, Punkt(8), Punkt(4), Punkt(10))     'a06
             Daemmung_einfuegen(view_psitherm, Punkt(7), Punkt(10), Punkt(9))         'a06
             'Zusammenstellung der Materialien
@@ -241,26 +241,26 @@ Partial Public Class Form_Waermebruecke_bauen
             choice.AddPoint(Punkt(21))                                                 'a03
             choice.AddPoint(Punkt(22))                                                 'a03
             choice.AddPoint(Punkt(23))                                                 'a03
-            view_psitherm.CreateHeatArea(choice, Material_YTONG_WM, False, PsiTherm.eMeshDensity.gross, False) 'a05
+            view_psitherm.CreateHeatArea(choice, Material_YTONG_WM, False, PsiTherm.eMeshDensity.grob, False) 'a05
             Dim Heizbereichspolygon_180_Heizestrich As New Poly2                                 'a05
             Heizbereichspolygon_180_Heizestrich.AddPoint(Punkt(30))                              'a05
             Heizbereichspolygon_180_Heizestrich.AddPoint(Punkt(31))                               'a05
             Heizbereichspolygon_180_Heizestrich.AddPoint(Punkt(32))                              'a05
             Heizbereichspolygon_180_Heizestrich.AddPoint(Punkt(33))                             'a05
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Heizestrich, Material_Mauerwerk_Innenputz, False, PsiTherm.eMeshDensity.tenuous, False) 'a05
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Heizestrich, Material_Mauerwerk_Innenputz, False, PsiTherm.eMeshDensity.fein, False) 'a05
             Daemmung_einfuegen(view_psitherm, Punkt(30), Punkt(33), Punkt(31))
             Dim Heizbereichspolygon_180_Putz As New Poly2()                 'a06
             Heizbereichspolygon_180_Putz.AddPoint(Punkt(40))                     'a06
             Heizbereichspolygon_180_Putz.AddPoint(Punkt(41))                     'a06
             Heizbereichspolygon_180_Putz.AddPoint(Punkt(42))                     'a06
             Heizbereichspolygon_180_Putz.AddPoint(Punkt(43))                     'a06
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz, Material_Mauerwerk_Multipor_WI, False, PsiTherm.eMeshDensity.gross, False) 'a06
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz, Material_Mauerwerk_Multipor_WI, False, PsiTherm.eMeshDensity.grob, False) 'a06
             Dim Heizbereichspolygon_180_Ytong_WM As New Poly2()                                 'a05
             Heizbereichspolygon_180_Ytong_WM.AddPoint(Punkt(50))                              'a05
             Heizbereichspolygon_180_Ytong_WM.AddPoint(Punkt(51))                               'a05
             Heizbereichspolygon_180_Ytong_WM.AddPoint(Punkt(52))                              'a05
             Heizbereichspolygon_180_Ytong_WM.AddPoint(Punkt(53))                             'a05
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Ytong_WM, Material_Steildach, False, PsiTherm.eMeshDensity.tenuous, False) 'a05
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Ytong_WM, Material_Steildach, False, PsiTherm.eMeshDensity.fein, False) 'a05
             '-----------Heizestrich----------------
             Dim Heizbereichspolygon_180_Ytong As New Poly2()      'a04
             Heizbereichspolygon_180_Ytong.AddPoint(Punkt(100))                     'a04
@@ -269,13 +269,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Heizbereichspolygon_180_Ytong.AddPoint(Punkt(103))                     'a04
             Heizbereichspolygon_180_Ytong.AddPoint(Punkt(104))                     'a04
             Heizbereichspolygon_180_Ytong.AddPoint(Punkt(105))                     'a04
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Ytong, Material_Putz, False, PsiTherm.eMeshDensity.tenuous, False) 'a04
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Ytong, Material_Putz, False, PsiTherm.eMeshDensity.fein, False) 'a04
             Dim Heizbereichspolygon_180_Estrich_2 As New Poly2()       'a04
             Heizbereichspolygon_180_Estrich_2.AddPoint(Punkt(110))                     'a04
             Heizbereichspolygon_180_Estrich_2.AddPoint(Punkt(111))                     'a04
             Heizbereichspolygon_180_Estrich_2.AddPoint(Punkt(112))                     'a04
             Heizbereichspolygon_180_Estrich_2.AddPoint(Punkt(113))                     'a04
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Estrich_2, Material_Steildach, False, PsiTherm.eMeshDensity.middle, False) 'a04
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Estrich_2, Material_Steildach, False, PsiTherm.eMeshDensity.mittel, False) 'a04
             '-----------Heizestrich Ende ----------------
             Dim Heizbereichspolygon_180_Sp_67_08_Stahlbeton As New Poly2()                 'a04
             Heizbereichspolygon_180_Sp_67_08_Stahlbeton.AddPoint(Punkt(150))                    'a04
@@ -284,33 +284,33 @@ Partial Public Class Form_Waermebruecke_bauen
             Heizbereichspolygon_180_Sp_67_08_Stahlbeton.AddPoint(Punkt(153))                     'a04
             Heizbereichspolygon_180_Sp_67_08_Stahlbeton.AddPoint(Punkt(154))                     'a04
             Heizbereichspolygon_180_Sp_67_08_Stahlbeton.AddPoint(Punkt(155))                     'a04
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Sp_67_08_Stahlbeton, Material_YTONG_WM, False, PsiTherm.eMeshDensity.gross, False) 'a04
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Sp_67_08_Stahlbeton, Material_YTONG_WM, False, PsiTherm.eMeshDensity.grob, False) 'a04
             Dim Heizbereichspolygon_180_Putz_links As New Poly2()                       'a06
             Heizbereichspolygon_180_Putz_links.AddPoint(Punkt(160))                  'a06
             Heizbereichspolygon_180_Putz_links.AddPoint(Punkt(161))                    'a06
             Heizbereichspolygon_180_Putz_links.AddPoint(Punkt(162))                  'a06
             Heizbereichspolygon_180_Putz_links.AddPoint(Punkt(163))                 'a06
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz_links, Material_Mauerwerk_Innenputz, False, PsiTherm.eMeshDensity.tenuous, False) 'a06
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz_links, Material_Mauerwerk_Innenputz, False, PsiTherm.eMeshDensity.fein, False) 'a06
             Daemmung_einfuegen(view_psitherm, Punkt(160), Punkt(163), Punkt(161))   'a06
             Dim Heizbereichspolygon_180_Putz_oben As New Poly2()                      'a06
             Heizbereichspolygon_180_Putz_oben.AddPoint(Punkt(164))                    'a06
             Heizbereichspolygon_180_Putz_oben.AddPoint(Punkt(165))                 'a06
             Heizbereichspolygon_180_Putz_oben.AddPoint(Punkt(166))                 'a06
             Heizbereichspolygon_180_Putz_oben.AddPoint(Punkt(167))                 'a06
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz_oben, Material_Mauerwerk_Innenputz, False, PsiTherm.eMeshDensity.tenuous, False) 'a06
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz_oben, Material_Mauerwerk_Innenputz, False, PsiTherm.eMeshDensity.fein, False) 'a06
             Daemmung_einfuegen(view_psitherm, Punkt(164), Punkt(165), Punkt(167), Punkt(166))   'a06
             Dim Heizbereichspolygon_180_Putz_oben_Ecke_Mitte As New Poly2()           'a06
             Heizbereichspolygon_180_Putz_oben_Ecke_Mitte.AddPoint(Punkt(170))       'a06
             Heizbereichspolygon_180_Putz_oben_Ecke_Mitte.AddPoint(Punkt(171))      'a06
             Heizbereichspolygon_180_Putz_oben_Ecke_Mitte.AddPoint(Punkt(172))       'a06
             Heizbereichspolygon_180_Putz_oben_Ecke_Mitte.AddPoint(Punkt(173))      'a06
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz_oben_Ecke_Mitte, Material_Mauerwerk_Multipor_WI, False, PsiTherm.eMeshDensity.gross, False) 'a06
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Putz_oben_Ecke_Mitte, Material_Mauerwerk_Multipor_WI, False, PsiTherm.eMeshDensity.grob, False) 'a06
             Dim Heizbereichspolygon_180_Ytong_WA As New Poly2()      'a05
             Heizbereichspolygon_180_Ytong_WA.AddPoint(Punkt(180))                     'a05
             Heizbereichspolygon_180_Ytong_WA.AddPoint(Punkt(181))                     'a05
             Heizbereichspolygon_180_Ytong_WA.AddPoint(Punkt(182))                     'a05
             Heizbereichspolygon_180_Ytong_WA.AddPoint(Punkt(183))                     'a05
-            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Ytong_WA, Material_Steildach, False, PsiTherm.eMeshDensity.tenuous, False) 'a05
+            view_psitherm.CreateHeatArea(Heizbereichspolygon_180_Ytong_WA, Material_Steildach, False, PsiTherm.eMeshDensity.fein, False) 'a05
             'Innen generell= links oben, Außen generell=rechts unten
             'Randbedingung 1 (Außen)
             Dim aussen_1 As New Poly2()
@@ -318,7 +318,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' x. It goes from the lowest point of the detail up to the top edge.
             aussen_1.AddPoint(Punkt(182))
             aussen_1.AddPoint(Punkt(52))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.outside, aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Aussen1, aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             'Randbedingung 2 (Innen)
             Dim innen_1 As New Poly2()
             ' All four inner boundary segments use the same RB_Innen_2 values. They cover the wall
@@ -326,31 +326,31 @@ Partial Public Class Form_Waermebruecke_bauen
             ' 154.
             innen_1.AddPoint(Punkt(23))
             innen_1.AddPoint(Punkt(1))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'Randbedingung 2.1 (Innen)
             Dim innen_2 As New Poly2()                                          'a03
             innen_2.AddPoint(Punkt(1))                                                 'a03
             innen_2.AddPoint(Punkt(3))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'Randbedingung 2.2 (Innen)
             Dim innen_3 As New Poly2()                                          'a03
             innen_3.AddPoint(Punkt(153))                                                 'a03
             innen_3.AddPoint(Punkt(154))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim innen_4 As New Poly2()                                          'a03
             innen_4.AddPoint(Punkt(154))                                                 'a03
             innen_4.AddPoint(Punkt(155))
-            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.inside, innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            view_psitherm.CreateHeatBoundary(PsiTherm.BoundaryType.Innen2, innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             'U-Wert-Schnitt
             view_psitherm.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)
 
             ' Any value other than 0, 1 or 2 leaves the view's calculation type unchanged.
             Select Case Berechnungsart
                 Case 0, 1
-                    view_psitherm.CalculationType = PsiTherm.eCalculationType.psiValue
+                    view_psitherm.CalculationType = PsiTherm.eCalculationType.Heatings
                 Case 2
-                    view_psitherm.CalculationType = PsiTherm.eCalculationType.fRSI
+                    view_psitherm.CalculationType = PsiTherm.eCalculationType.Krwmean
             End Select
 
             ' Bemaßung

@@ -60,7 +60,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Putz_1.AddPoint(Punkt(6))
             Call Putz_1.AddPoint(Punkt(9))
             Call Putz_1.AddPoint(Punkt(3))
-            Call DetailView.CreateHeatArea(Putz_1, AECMaterial_Putz, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Putz_1, AECMaterial_Putz, False, eMeshDensity.eNormal, False)
             '===========================================================================================================================
             '=== Mauerwerk oben ========================================================================================================
             Dim Mauerwerk_1 As New Poly2
@@ -68,7 +68,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Mauerwerk_1.AddPoint(Punkt(2))
             Call Mauerwerk_1.AddPoint(Punkt(8))
             Call Mauerwerk_1.AddPoint(Punkt(5))
-            Call DetailView.CreateHeatArea(Mauerwerk_1, AECMaterial_Mauerwerk, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(Mauerwerk_1, AECMaterial_Mauerwerk, False, eMeshDensity.eVeryLow, False)
             Call Daemmung_einfuegen(DetailView, Punkt(1), Punkt(2), Punkt(5))
             '===========================================================================================================================
             '=== Decke =================================================================================================================
@@ -77,7 +77,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Decke_1.AddPoint(Punkt(8))
             Call Decke_1.AddPoint(Punkt(4))
             Call Decke_1.AddPoint(Punkt(9))
-            Call DetailView.CreateHeatArea(Decke_1, AECMaterial_Decke_untere_Lage, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Decke_1, AECMaterial_Decke_untere_Lage, False, eMeshDensity.eNormal, False)
             Call Daemmung_einfuegen(DetailView, Punkt(8), Punkt(4), Punkt(10))
             Call Daemmung_einfuegen(DetailView, Punkt(7), Punkt(10), Punkt(9))
             '===========================================================================================================================
@@ -87,7 +87,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Stahlbeton_1.AddPoint(Punkt(101))
             Call Stahlbeton_1.AddPoint(Punkt(102))
             Call Stahlbeton_1.AddPoint(Punkt(103))
-            Call DetailView.CreateHeatArea(Stahlbeton_1, AECMaterial_Daemmung, False, eMeshDensity.tenuous, False)
+            Call DetailView.CreateHeatArea(Stahlbeton_1, AECMaterial_Daemmung, False, eMeshDensity.eHigh, False)
             '===========================================================================================================================
             '=== Stahlbeton unten ======================================================================================================
             Dim Stahlbeton_2 As New Poly2
@@ -95,28 +95,28 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Stahlbeton_2.AddPoint(Punkt(21))
             Call Stahlbeton_2.AddPoint(Punkt(22))
             Call Stahlbeton_2.AddPoint(Punkt(23))
-            Call DetailView.CreateHeatArea(Stahlbeton_2, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.tenuous, False)
+            Call DetailView.CreateHeatArea(Stahlbeton_2, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.eHigh, False)
             '===========================================================================================================================
             Dim Stahlbeton_3 As New Poly2
             Call Stahlbeton_3.AddPoint(Punkt(40))
             Call Stahlbeton_3.AddPoint(Punkt(41))
             Call Stahlbeton_3.AddPoint(Punkt(42))
             Call Stahlbeton_3.AddPoint(Punkt(43))
-            Call DetailView.CreateHeatArea(Stahlbeton_3, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Stahlbeton_3, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.eNormal, False)
             '===========================================================================================================================
             Dim Stahlbeton_4 As New Poly2
             Call Stahlbeton_4.AddPoint(Punkt(30))
             Call Stahlbeton_4.AddPoint(Punkt(31))
             Call Stahlbeton_4.AddPoint(Punkt(32))
             Call Stahlbeton_4.AddPoint(Punkt(33))
-            Call DetailView.CreateHeatArea(Stahlbeton_4, AECMaterial_Stahlbeton_obere_Lage, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(Stahlbeton_4, AECMaterial_Stahlbeton_obere_Lage, False, eMeshDensity.eVeryLow, False)
             '=== Mauerwerk innen =======================================================================================================
             Dim Mauerwerk_3 As New Poly2
             Call Mauerwerk_3.AddPoint(Punkt(50))
             Call Mauerwerk_3.AddPoint(Punkt(51))
             Call Mauerwerk_3.AddPoint(Punkt(52))
             Call Mauerwerk_3.AddPoint(Punkt(53))
-            Call DetailView.CreateHeatArea(Mauerwerk_3, AECMaterial_Decke_untere_Lage, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Mauerwerk_3, AECMaterial_Decke_untere_Lage, False, eMeshDensity.eNormal, False)
             Call Daemmung_einfuegen(DetailView, Punkt(50), Punkt(53), Punkt(51))
             '===========================================================================================================================
             '=== Putz innen ============================================================================================================
@@ -127,7 +127,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Putz_2.AddPoint(Punkt(63))
             Call Putz_2.AddPoint(Punkt(64))
             Call Putz_2.AddPoint(Punkt(65))
-            Call DetailView.CreateHeatArea(Putz_2, AECMaterial_Daemmung_Fuge, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(Putz_2, AECMaterial_Daemmung_Fuge, False, eMeshDensity.eVeryLow, False)
             '===========================================================================================================================
             '=== Gipskarton unten ======================================================================================================
             Dim Gipskarton_1 As New Poly2
@@ -135,7 +135,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Gipskarton_1.AddPoint(Punkt(81))
             Call Gipskarton_1.AddPoint(Punkt(82))
             Call Gipskarton_1.AddPoint(Punkt(83))
-            Call DetailView.CreateHeatArea(Gipskarton_1, AECMaterial_Mauerwerk_Multipor_WA, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(Gipskarton_1, AECMaterial_Mauerwerk_Multipor_WA, False, eMeshDensity.eVeryLow, False)
             '===========================================================================================================================
             '=== Mauerwerk außen =======================================================================================================
             Dim Mauerwerk_2 As New Poly2
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Mauerwerk_2.AddPoint(Punkt(71))
             Call Mauerwerk_2.AddPoint(Punkt(72))
             Call Mauerwerk_2.AddPoint(Punkt(73))
-            Call DetailView.CreateHeatArea(Mauerwerk_2, AECMaterial_Daemmung_Fuge_transparent, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Mauerwerk_2, AECMaterial_Daemmung_Fuge_transparent, False, eMeshDensity.eNormal, False)
             '===========================================================================================================================
             '=== Daemmung außen ========================================================================================================
             Dim Daemmung_2 As New Poly2
@@ -153,7 +153,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Daemmung_2.AddPoint(Punkt(93))
             Call Daemmung_2.AddPoint(Punkt(94))
             Call Daemmung_2.AddPoint(Punkt(95))
-            Call DetailView.CreateHeatArea(Daemmung_2, AECMaterial_Mauerwerk_Multipor_WI, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Daemmung_2, AECMaterial_Mauerwerk_Multipor_WI, False, eMeshDensity.eNormal, False)
             Call Daemmung_einfuegen(DetailView, Punkt(95), Punkt(90), Punkt(91))
             '===========================================================================================================================
 
@@ -164,7 +164,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Estrich_1.AddPoint(Punkt(181))
             Call Estrich_1.AddPoint(Punkt(182))
             Call Estrich_1.AddPoint(Punkt(183))
-            Call DetailView.CreateHeatArea(Estrich_1, AECMaterial_Stahlbeton_untere_Lage, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Estrich_1, AECMaterial_Stahlbeton_untere_Lage, False, eMeshDensity.eNormal, False)
             Call Daemmung_einfuegen(DetailView, Punkt(180), Punkt(181), Punkt(183), Punkt(182))
             '===========================================================================================================================
 
@@ -174,7 +174,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Gipskarton_2.AddPoint(Punkt(191))
             Call Gipskarton_2.AddPoint(Punkt(192))
             Call Gipskarton_2.AddPoint(Punkt(193))
-            Call DetailView.CreateHeatArea(Gipskarton_2, AECMaterial_Daemmung_Fuge, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(Gipskarton_2, AECMaterial_Daemmung_Fuge, False, eMeshDensity.eVeryLow, False)
             '===========================================================================================================================
 
             '=== Mauerwerk unten ======================================================================================================
@@ -183,7 +183,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Mauerwerk_5.AddPoint(Punkt(111))
             Call Mauerwerk_5.AddPoint(Punkt(112))
             Call Mauerwerk_5.AddPoint(Punkt(113))
-            Call DetailView.CreateHeatArea(Mauerwerk_5, AECMaterial_Decke_untere_Lage, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Mauerwerk_5, AECMaterial_Decke_untere_Lage, False, eMeshDensity.eNormal, False)
             Call Daemmung_einfuegen(DetailView, Punkt(110), Punkt(113), Punkt(111))
             '===========================================================================================================================
 
@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Beton_3.AddPoint(Punkt(121))
             Call Beton_3.AddPoint(Punkt(122))
             Call Beton_3.AddPoint(Punkt(123))
-            Call DetailView.CreateHeatArea(Beton_3, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.middle, False)
+            Call DetailView.CreateHeatArea(Beton_3, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.eNormal, False)
             '===========================================================================================================================
 
             '=== Mauerwerk Übergang ======================================================================================================
@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call MauerwerkUE_1.AddPoint(Punkt(131))
             Call MauerwerkUE_1.AddPoint(Punkt(132))
             Call MauerwerkUE_1.AddPoint(Punkt(133))
-            Call DetailView.CreateHeatArea(MauerwerkUE_1, AECMaterial_Stahlbeton_obere_Lage, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(MauerwerkUE_1, AECMaterial_Stahlbeton_obere_Lage, False, eMeshDensity.eVeryLow, False)
             '===========================================================================================================================
 
             '=== Daemmung oben ======================================================================================================
@@ -211,7 +211,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Daemmung_3.AddPoint(Punkt(151))
             Call Daemmung_3.AddPoint(Punkt(152))
             Call Daemmung_3.AddPoint(Punkt(153))
-            Call DetailView.CreateHeatArea(Daemmung_3, AECMaterial_Daemmung_Fuge, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(Daemmung_3, AECMaterial_Daemmung_Fuge, False, eMeshDensity.eVeryLow, False)
             '===========================================================================================================================
 
             '=== Putz oben ======================================================================================================
@@ -220,7 +220,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Putz_3.AddPoint(Punkt(161))
             Call Putz_3.AddPoint(Punkt(162))
             Call Putz_3.AddPoint(Punkt(163))
-            Call DetailView.CreateHeatArea(Putz_3, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.tenuous, False)
+            Call DetailView.CreateHeatArea(Putz_3, AECMaterial_Stahlbeton_Fuge, False, eMeshDensity.eHigh, False)
             '===========================================================================================================================
 
             '=== Mauerwerk Übergang oben ======================================================================================================
@@ -229,7 +229,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call MauerwerkUE_2.AddPoint(Punkt(171))
             Call MauerwerkUE_2.AddPoint(Punkt(172))
             Call MauerwerkUE_2.AddPoint(Punkt(173))
-            Call DetailView.CreateHeatArea(MauerwerkUE_2, AECMaterial_Stahlbeton_obere_Lage, False, eMeshDensity.gross, False)
+            Call DetailView.CreateHeatArea(MauerwerkUE_2, AECMaterial_Stahlbeton_obere_Lage, False, eMeshDensity.eVeryLow, False)
             '===========================================================================================================================
 
             '=== Randbedingung außen ==========================================================================================
@@ -280,9 +280,9 @@ Partial Public Class Form_Waermebruecke_bauen
             '===Berechnungsart bestimmen=================================================================================================
             Select Case Rechenart
                 Case 0, 1
-                    DetailView.CalculationType = eCalculationType.psiValue
+                    DetailView.CalculationType = eCalculationType.eNormUCalculation
                 Case 2
-                    DetailView.CalculationType = eCalculationType.fRSI
+                    DetailView.CalculationType = eCalculationType.eCorrectSimplifiedUPsiCalculation
                 Case Else
             End Select
             '=====================================================================================================================

@@ -49,42 +49,42 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk.AddPoint(punkt(3))
             PolyMauerwerk.AddPoint(punkt(4))
             PolyMauerwerk.AddPoint(punkt(5))
-            PsiThermView.CreateHeatArea(PolyMauerwerk, Material_1, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(PolyMauerwerk, Material_1, False, eMeshDensity.Normal, False)
 
             Dim PolyPutz As New Poly2
             PolyPutz.AddPoint(punkt(10))
             PolyPutz.AddPoint(punkt(11))
             PolyPutz.AddPoint(punkt(12))
             PolyPutz.AddPoint(punkt(13))
-            PsiThermView.CreateHeatArea(PolyPutz, Material_2, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(PolyPutz, Material_2, False, eMeshDensity.Fine, False)
 
             Dim PolyMauerwerk_2 As New Poly2
             PolyMauerwerk_2.AddPoint(punkt(30))
             PolyMauerwerk_2.AddPoint(punkt(31))
             PolyMauerwerk_2.AddPoint(punkt(32))
             PolyMauerwerk_2.AddPoint(punkt(33))
-            PsiThermView.CreateHeatArea(PolyMauerwerk_2, Material_3, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(PolyMauerwerk_2, Material_3, False, eMeshDensity.Normal, False)
 
             Dim Polydaemmung As New Poly2
             Polydaemmung.AddPoint(punkt(50))
             Polydaemmung.AddPoint(punkt(51))
             Polydaemmung.AddPoint(punkt(52))
             Polydaemmung.AddPoint(punkt(53))
-            PsiThermView.CreateHeatArea(Polydaemmung, Material_6, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Polydaemmung, Material_6, False, eMeshDensity.Fine, False)
 
             Dim Polyputz_1 As New Poly2
             Polyputz_1.AddPoint(punkt(60))
             Polyputz_1.AddPoint(punkt(61))
             Polyputz_1.AddPoint(punkt(62))
             Polyputz_1.AddPoint(punkt(63))
-            PsiThermView.CreateHeatArea(Polyputz_1, Rand_1, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Polyputz_1, Rand_1, False, eMeshDensity.Coarse, False)
 
             Dim Polyputz_Dicht As New Poly2
             Polyputz_Dicht.AddPoint(punkt(110))
             Polyputz_Dicht.AddPoint(punkt(111))
             Polyputz_Dicht.AddPoint(punkt(112))
             Polyputz_Dicht.AddPoint(punkt(113))
-            PsiThermView.CreateHeatArea(Polyputz_Dicht, Rand_3, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Polyputz_Dicht, Rand_3, False, eMeshDensity.Coarse, False)
             Daemmung_einfuegen(PsiThermView, punkt(110), punkt(113), punkt(111))
 
             Dim Polyputz_1_2 As New Poly2
@@ -92,14 +92,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Polyputz_1_2.AddPoint(punkt(121))
             Polyputz_1_2.AddPoint(punkt(122))
             Polyputz_1_2.AddPoint(punkt(123))
-            PsiThermView.CreateHeatArea(Polyputz_1_2, Material_2, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Polyputz_1_2, Material_2, False, eMeshDensity.Coarse, False)
 
             Dim Polyputz_2 As New Poly2
             Polyputz_2.AddPoint(punkt(70))
             Polyputz_2.AddPoint(punkt(71))
             Polyputz_2.AddPoint(punkt(72))
             Polyputz_2.AddPoint(punkt(73))
-            PsiThermView.CreateHeatArea(Polyputz_2, Material_7, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Polyputz_2, Material_7, False, eMeshDensity.Fine, False)
             Daemmung_einfuegen(PsiThermView, punkt(71), punkt(70), punkt(72))
 
             Dim Polyputz_3 As New Poly2
@@ -107,7 +107,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polyputz_3.AddPoint(punkt(81))
             Polyputz_3.AddPoint(punkt(82))
             Polyputz_3.AddPoint(punkt(83))
-            PsiThermView.CreateHeatArea(Polyputz_3, Material_7, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Polyputz_3, Material_7, False, eMeshDensity.Fine, False)
             Daemmung_einfuegen(PsiThermView, punkt(81), punkt(80), punkt(82))
 
             Dim Rand_Polyputz_1 As New Poly2
@@ -115,21 +115,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_Polyputz_1.AddPoint(punkt(91))
             Rand_Polyputz_1.AddPoint(punkt(92))
             Rand_Polyputz_1.AddPoint(punkt(93))
-            PsiThermView.CreateHeatArea(Rand_Polyputz_1, Rand_2, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Rand_Polyputz_1, Rand_2, False, eMeshDensity.Coarse, False)
 
             Dim Rand_Polyputz_3 As New Poly2
             Rand_Polyputz_3.AddPoint(punkt(100))
             Rand_Polyputz_3.AddPoint(punkt(101))
             Rand_Polyputz_3.AddPoint(punkt(102))
             Rand_Polyputz_3.AddPoint(punkt(103))
-            PsiThermView.CreateHeatArea(Rand_Polyputz_3, Rand_2, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Rand_Polyputz_3, Rand_2, False, eMeshDensity.Coarse, False)
 
             Dim Dachdaemmung As New Poly2
             Dachdaemmung.AddPoint(punkt(150))
             Dachdaemmung.AddPoint(punkt(151))
             Dachdaemmung.AddPoint(punkt(152))
             Dachdaemmung.AddPoint(punkt(153))
-            PsiThermView.CreateHeatArea(Dachdaemmung, Material_5, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Dachdaemmung, Material_5, False, eMeshDensity.Fine, False)
             Daemmung_einfuegen(PsiThermView, punkt(151), punkt(150), punkt(152))
 
             Dim Mauerwerk As New Poly2
@@ -137,20 +137,20 @@ Partial Public Class Form_Waermebruecke_bauen
             Mauerwerk.AddPoint(punkt(161))
             Mauerwerk.AddPoint(punkt(162))
             Mauerwerk.AddPoint(punkt(163))
-            PsiThermView.CreateHeatArea(Mauerwerk, Material_4, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Mauerwerk, Material_4, False, eMeshDensity.Normal, False)
 
             Dim Grenze_4 As New Poly2
             Grenze_4.AddPoint(punkt(32))
             Grenze_4.AddPoint(punkt(31))
             ' Grenze_4 and Grenze_5 share punkt(31), so the two outer boundaries form one
             ' continuous edge.
-            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Grenze_4,
+            PsiThermView.CreateHeatBoundary(BoundaryType.Cooling, Grenze_4,
                                             RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Grenze_5 As New Poly2
             Grenze_5.AddPoint(punkt(31))
             Grenze_5.AddPoint(punkt(73))
-            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Grenze_5,
+            PsiThermView.CreateHeatBoundary(BoundaryType.Cooling, Grenze_5,
                                             RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Grenze_1 As New Poly2
@@ -158,13 +158,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_1.AddPoint(punkt(161))
             ' Grenze_1 and Grenze_2 both start at punkt(160), so the two inner boundaries meet
             ' there.
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_1,
+            PsiThermView.CreateHeatBoundary(BoundaryType.Heating, Grenze_1,
                                             RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Grenze_2 As New Poly2
             Grenze_2.AddPoint(punkt(160))
             Grenze_2.AddPoint(punkt(5))
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_2,
+            PsiThermView.CreateHeatBoundary(BoundaryType.Heating, Grenze_2,
                                             RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U2 reads Wirkungslaenge(2), so the dimension step must size that array to at least
@@ -176,11 +176,11 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
                 ' Dimension chains are only added for the Normal cases. Balcony gets none.
                 Case 0, 1
-                    PsiThermView.CalculationType = eCalculationType.psiValue
+                    PsiThermView.CalculationType = eCalculationType.Normal
                     Masskette_einfuegen(PsiThermView, punkt(220), punkt(221), -0.3, "AAW")
                     Masskette_einfuegen(PsiThermView, punkt(222), punkt(223), -0.3, "AD")
                 Case 2
-                    PsiThermView.CalculationType = eCalculationType.fRSI
+                    PsiThermView.CalculationType = eCalculationType.Balcony
             End Select
 
             Text_einfuegen(PsiThermView, punkt(210), My.Resources.Text_Beheizt, HAlignment.Left)
@@ -481,7 +481,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyMauerwerk.AddPoint(punkt(3))
             PolyMauerwerk.AddPoint(punkt(2))
             PolyMauerwerk.AddPoint(punkt(1))
-            PsiThermView.CreateHeatArea(PolyMauerwerk, Material_1, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(PolyMauerwerk, Material_1, False, eMeshDensity.Normal, False)
 
             Dim PolyPutz As New Poly2
             PolyPutz.AddPoint(punkt(50))
@@ -490,7 +490,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyPutz.AddPoint(punkt(53))
             PolyPutz.AddPoint(punkt(52))
             PolyPutz.AddPoint(punkt(51))
-            PsiThermView.CreateHeatArea(PolyPutz, Material_2, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(PolyPutz, Material_2, False, eMeshDensity.Fine, False)
             ' Called after the area with that area's corner points, once for each half of the
             ' layer, with punkt(50) and punkt(53) shared between the two calls.
             Daemmung_einfuegen(PsiThermView, punkt(55), punkt(50), punkt(54), punkt(53))
@@ -503,7 +503,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_Putz_Dach.AddPoint(punkt(63))
             Poly_Putz_Dach.AddPoint(punkt(62))
             Poly_Putz_Dach.AddPoint(punkt(61))
-            PsiThermView.CreateHeatArea(Poly_Putz_Dach, Material_3, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Poly_Putz_Dach, Material_3, False, eMeshDensity.Normal, False)
 
             ' This edge area has only three points: punkt(20), punkt(21) and the mirrored
             ' punkt(31).
@@ -511,21 +511,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_Mitte.AddPoint(punkt(10))
             Rand_Mitte.AddPoint(punkt(11))
             Rand_Mitte.AddPoint(punkt(12))
-            PsiThermView.CreateHeatArea(Rand_Mitte, Rand_1, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Rand_Mitte, Rand_1, False, eMeshDensity.Coarse, False)
 
             Dim Putz_Dach As New Poly2
             Putz_Dach.AddPoint(punkt(20))
             Putz_Dach.AddPoint(punkt(21))
             Putz_Dach.AddPoint(punkt(22))
             Putz_Dach.AddPoint(punkt(23))
-            PsiThermView.CreateHeatArea(Putz_Dach, Material_4, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Putz_Dach, Material_4, False, eMeshDensity.Fine, False)
 
             Dim Putz_Dach_2 As New Poly2
             Putz_Dach_2.AddPoint(punkt(30))
             Putz_Dach_2.AddPoint(punkt(31))
             Putz_Dach_2.AddPoint(punkt(32))
             Putz_Dach_2.AddPoint(punkt(33))
-            PsiThermView.CreateHeatArea(Putz_Dach_2, Material_4, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Putz_Dach_2, Material_4, False, eMeshDensity.Fine, False)
 
             Dim Dach As New Poly2
             Dach.AddPoint(punkt(40))
@@ -535,7 +535,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dach.AddPoint(punkt(44))
             Dach.AddPoint(punkt(45))
             Dach.AddPoint(punkt(46))
-            PsiThermView.CreateHeatArea(Dach, Material_5, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Dach, Material_5, False, eMeshDensity.Fine, False)
 
             Dim Grenze_2 As New Poly2
             Grenze_2.AddPoint(punkt(46))
@@ -543,7 +543,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_2.AddPoint(punkt(44))
             ' Cooling marks the outer surface, which is the top of the roof covering running over
             ' both halves.
-            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Grenze_2,
+            PsiThermView.CreateHeatBoundary(BoundaryType.Cooling, Grenze_2,
                                             RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Grenze_1 As New Poly2
@@ -552,7 +552,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_1.AddPoint(punkt(1))
             ' Heating marks the inner surface, which is the line punkt(5)-punkt(0)-punkt(1) on the
             ' side where the Text_Beheizt label sits, 0.7 below punkt(0).
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Grenze_1,
+            PsiThermView.CreateHeatBoundary(BoundaryType.Heating, Grenze_1,
                                             RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' Wirkungslaenge(1) is the sum of the legs punkt(46)-punkt(45) and
@@ -568,11 +568,11 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' without them. Any other value leaves CalculationType as CreatePsiThermView set
                 ' it and adds no chains.
                 Case 0, 1
-                    PsiThermView.CalculationType = eCalculationType.psiValue
+                    PsiThermView.CalculationType = eCalculationType.Normal
                     Masskette_einfuegen(PsiThermView, punkt(220), punkt(221), -0.3)
                     Masskette_einfuegen(PsiThermView, punkt(222), punkt(223), -0.3)
                 Case 2
-                    PsiThermView.CalculationType = eCalculationType.fRSI
+                    PsiThermView.CalculationType = eCalculationType.Balcony
             End Select
 
             Text_einfuegen(PsiThermView, punkt(210), My.Resources.Text_Beheizt, HAlignment.Left)

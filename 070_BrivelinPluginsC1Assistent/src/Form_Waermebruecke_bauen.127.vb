@@ -214,7 +214,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_132.AddPoint(Punkt(24))
             Flaeche_132.AddPoint(Punkt(25))
 
-            PsiThermView.CreateHeatArea(Flaeche_132, Mauerwerk_1, , eMeshDensity.gross)
+            PsiThermView.CreateHeatArea(Flaeche_132, Mauerwerk_1, , eMeshDensity.coarse)
 
             Daemmung_einfuegen(PsiThermView, Punkt(21), Punkt(20), Punkt(22), Punkt(23))
             Daemmung_einfuegen(PsiThermView, Punkt(25), Punkt(20), Punkt(24), Punkt(23))
@@ -240,7 +240,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_113.AddPoint(Punkt(34))
             Flaeche_113.AddPoint(Punkt(35))
 
-            PsiThermView.CreateHeatArea(Flaeche_113, Mauerwerk_1, , eMeshDensity.gross)
+            PsiThermView.CreateHeatArea(Flaeche_113, Mauerwerk_1, , eMeshDensity.coarse)
 
             Daemmung_einfuegen(PsiThermView, Punkt(31), Punkt(30), Punkt(32), Punkt(33))
             Daemmung_einfuegen(PsiThermView, Punkt(35), Punkt(30), Punkt(34), Punkt(33))
@@ -276,7 +276,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_133.AddPoint(Punkt(106))
             Flaeche_133.AddPoint(Punkt(107))
 
-            PsiThermView.CreateHeatArea(Flaeche_133, Daemmung, , eMeshDensity.gross)
+            PsiThermView.CreateHeatArea(Flaeche_133, Daemmung, , eMeshDensity.coarse)
 
 
             ' The outer face of layer e, from the top edge to the bottom edge, gets the Aussen
@@ -285,7 +285,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_7_8.AddPoint(Punkt(101))
             Kante_7_8.AddPoint(Punkt(102))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.adiabat, _
+            PsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, _
                                             Kante_7_8, _
                                             RB_Aussen_1_Farbe, _
                                             RB_Aussen_1_Text, _
@@ -304,7 +304,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_1_2.AddPoint(Punkt(2))
             Kante_1_2.AddPoint(Punkt(41))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, _
+            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, _
                                             Kante_1_2, _
                                             RB_Innen_2_Farbe, _
                                             RB_Innen_2_Text, _
@@ -322,7 +322,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kante_15_16.AddPoint(Punkt(10))
             Kante_15_16.AddPoint(Punkt(17))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, _
+            PsiThermView.CreateHeatBoundary(BoundaryType.Exterior, _
                                             Kante_15_16, _
                                             RB_Innen_2_Farbe, _
                                             RB_Innen_2_Text, _
@@ -343,9 +343,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Values other than 0, 1 and 2 leave CalculationType as the view was created.
             Select Case Berechnungsart
                 Case 0, 1
-                    PsiThermView.CalculationType = eCalculationType.psiValue
+                    PsiThermView.CalculationType = eCalculationType.PsiAndFRs
                 Case 2
-                    PsiThermView.CalculationType = eCalculationType.fRSI
+                    PsiThermView.CalculationType = eCalculationType.Psi
             End Select
 
             ' The dimension chain is added only in the PsiAndFRs cases.

@@ -44,7 +44,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich1.AddPoint(Punkt(5))
             Bereich1.AddPoint(Punkt(6))
             Bereich1.AddPoint(Punkt(7))
-            psiDetail.CreateHeatArea(Bereich1, M1, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich1, M1, False, eMeshDensity.Normal, False)
             Dim Bereich2 As New CyMath.Geo2D.Poly2
             Bereich2.AddPoint(Punkt(20))
             Bereich2.AddPoint(Punkt(21))
@@ -52,7 +52,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich2.AddPoint(Punkt(23))
             Bereich2.AddPoint(Punkt(24))
             Bereich2.AddPoint(Punkt(25))
-            psiDetail.CreateHeatArea(Bereich2, M2, False, eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Bereich2, M2, False, eMeshDensity.Coarse, False)
             Daemmung_einfuegen(psiDetail, Punkt(21), Punkt(20), Punkt(22), Punkt(23))
             Daemmung_einfuegen(psiDetail, Punkt(25), Punkt(20), Punkt(24), Punkt(23))
             Dim Bereich3 As New CyMath.Geo2D.Poly2
@@ -64,7 +64,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich3.AddPoint(Punkt(15))
             Bereich3.AddPoint(Punkt(16))
             Bereich3.AddPoint(Punkt(17))
-            psiDetail.CreateHeatArea(Bereich3, M1, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich3, M1, False, eMeshDensity.Normal, False)
             Dim Bereich4 As New CyMath.Geo2D.Poly2
             Bereich4.AddPoint(Punkt(30))
             Bereich4.AddPoint(Punkt(31))
@@ -72,7 +72,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich4.AddPoint(Punkt(33))
             Bereich4.AddPoint(Punkt(34))
             Bereich4.AddPoint(Punkt(35))
-            psiDetail.CreateHeatArea(Bereich4, M2, False, eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Bereich4, M2, False, eMeshDensity.Coarse, False)
             Daemmung_einfuegen(psiDetail, Punkt(31), Punkt(30), Punkt(32), Punkt(33))
             Daemmung_einfuegen(psiDetail, Punkt(35), Punkt(30), Punkt(34), Punkt(33))
             Dim Bereich5 As New CyMath.Geo2D.Poly2
@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich5.AddPoint(Punkt(43))
             Bereich5.AddPoint(Punkt(44))
             Bereich5.AddPoint(Punkt(45))
-            psiDetail.CreateHeatArea(Bereich5, M3, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich5, M3, False, eMeshDensity.Normal, False)
             Dim Bereich6 As New CyMath.Geo2D.Poly2
             Bereich6.AddPoint(Punkt(50))
             Bereich6.AddPoint(Punkt(51))
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich6.AddPoint(Punkt(53))
             Bereich6.AddPoint(Punkt(54))
             Bereich6.AddPoint(Punkt(55))
-            psiDetail.CreateHeatArea(Bereich6, M3, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich6, M3, False, eMeshDensity.Normal, False)
             Dim Bereich7 As New CyMath.Geo2D.Poly2
             Bereich7.AddPoint(Punkt(100))
             Bereich7.AddPoint(Punkt(101))
@@ -100,7 +100,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich7.AddPoint(Punkt(105))
             Bereich7.AddPoint(Punkt(106))
             Bereich7.AddPoint(Punkt(107))
-            psiDetail.CreateHeatArea(Bereich7, M4, False, eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Bereich7, M4, False, eMeshDensity.Coarse, False)
 
             Dim Bereich8 As New CyMath.Geo2D.Poly2
             Bereich8.AddPoint(Punkt(101))
@@ -112,14 +112,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich9.AddPoint(Punkt(1))
             Bereich9.AddPoint(Punkt(2))
             Bereich9.AddPoint(Punkt(41))
-            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich9, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich9, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim Bereich10 As New CyMath.Geo2D.Poly2
             Bereich10.AddPoint(Punkt(51))
             Bereich10.AddPoint(Punkt(12))
             Bereich10.AddPoint(Punkt(11))
             Bereich10.AddPoint(Punkt(10))
             Bereich10.AddPoint(Punkt(17))
-            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             psiDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
 
@@ -127,11 +127,11 @@ Partial Public Class Form_Waermebruecke_bauen
             ' the view's calculation type unchanged.
             Select Case Bauen_Berechnungsart
                 Case 0
-                    psiDetail.CalculationType = eCalculationType.psiValue
+                    psiDetail.CalculationType = eCalculationType.CalcPsi
                 Case 1
-                    psiDetail.CalculationType = eCalculationType.psiValue
+                    psiDetail.CalculationType = eCalculationType.CalcPsi
                 Case 2
-                    psiDetail.CalculationType = eCalculationType.fRSI
+                    psiDetail.CalculationType = eCalculationType.CalculateF
             End Select
 
             ' The dimension chain exists only for the psi choices.
@@ -378,7 +378,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich1.AddPoint(Punkt(13))
             Bereich1.AddPoint(Punkt(14))
             Bereich1.AddPoint(Punkt(15))
-            psiDetail.CreateHeatArea(Bereich1, M1, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich1, M1, False, eMeshDensity.Normal, False)
             Dim Bereich2 As New CyMath.Geo2D.Poly2
             Bereich2.AddPoint(Punkt(20))
             Bereich2.AddPoint(Punkt(21))
@@ -386,20 +386,20 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich2.AddPoint(Punkt(23))
             Bereich2.AddPoint(Punkt(24))
             Bereich2.AddPoint(Punkt(25))
-            psiDetail.CreateHeatArea(Bereich2, M1, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich2, M1, False, eMeshDensity.Normal, False)
             Dim Bereich3 As New CyMath.Geo2D.Poly2
             Bereich3.AddPoint(Punkt(30))
             Bereich3.AddPoint(Punkt(31))
             Bereich3.AddPoint(Punkt(32))
             Bereich3.AddPoint(Punkt(33))
-            psiDetail.CreateHeatArea(Bereich3, M2, False, eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Bereich3, M2, False, eMeshDensity.Coarse, False)
             Daemmung_einfuegen(psiDetail, Punkt(30), Punkt(33), Punkt(31), Punkt(32))
             Dim Bereich4 As New CyMath.Geo2D.Poly2
             Bereich4.AddPoint(Punkt(40))
             Bereich4.AddPoint(Punkt(41))
             Bereich4.AddPoint(Punkt(42))
             Bereich4.AddPoint(Punkt(43))
-            psiDetail.CreateHeatArea(Bereich4, M2, False, eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Bereich4, M2, False, eMeshDensity.Coarse, False)
             Daemmung_einfuegen(psiDetail, Punkt(40), Punkt(43), Punkt(41), Punkt(42))
 
             Dim Bereich5 As New CyMath.Geo2D.Poly2
@@ -407,20 +407,20 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich5.AddPoint(Punkt(51))
             Bereich5.AddPoint(Punkt(52))
             Bereich5.AddPoint(Punkt(53))
-            psiDetail.CreateHeatArea(Bereich5, M5, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich5, M5, False, eMeshDensity.Normal, False)
             Dim Bereich6 As New CyMath.Geo2D.Poly2
             Bereich6.AddPoint(Punkt(60))
             Bereich6.AddPoint(Punkt(61))
             Bereich6.AddPoint(Punkt(62))
             Bereich6.AddPoint(Punkt(63))
-            psiDetail.CreateHeatArea(Bereich6, M5, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich6, M5, False, eMeshDensity.Normal, False)
 
             Dim Bereich7 As New CyMath.Geo2D.Poly2
             Bereich7.AddPoint(Punkt(70))
             Bereich7.AddPoint(Punkt(71))
             Bereich7.AddPoint(Punkt(72))
             Bereich7.AddPoint(Punkt(73))
-            psiDetail.CreateHeatArea(Bereich7, M6, False, eMeshDensity.tenuous, False)
+            psiDetail.CreateHeatArea(Bereich7, M6, False, eMeshDensity.Fine, False)
             Daemmung_einfuegen(psiDetail, Punkt(70), Punkt(73), Punkt(71), Punkt(72))
 
             Dim Bereich8 As New CyMath.Geo2D.Poly2
@@ -428,25 +428,25 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich8.AddPoint(Punkt(81))
             Bereich8.AddPoint(Punkt(82))
             Bereich8.AddPoint(Punkt(83))
-            psiDetail.CreateHeatArea(Bereich8, M5, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich8, M5, False, eMeshDensity.Normal, False)
             Dim Bereich9 As New CyMath.Geo2D.Poly2
             Bereich9.AddPoint(Punkt(90))
             Bereich9.AddPoint(Punkt(91))
             Bereich9.AddPoint(Punkt(92))
             Bereich9.AddPoint(Punkt(93))
-            psiDetail.CreateHeatArea(Bereich9, M5, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich9, M5, False, eMeshDensity.Normal, False)
             Dim Bereich10 As New CyMath.Geo2D.Poly2
             Bereich10.AddPoint(Punkt(100))
             Bereich10.AddPoint(Punkt(101))
             Bereich10.AddPoint(Punkt(102))
             Bereich10.AddPoint(Punkt(103))
-            psiDetail.CreateHeatArea(Bereich10, M4, False, eMeshDensity.gross, False)
+            psiDetail.CreateHeatArea(Bereich10, M4, False, eMeshDensity.Coarse, False)
             Dim Bereich11 As New CyMath.Geo2D.Poly2
             Bereich11.AddPoint(Punkt(110))
             Bereich11.AddPoint(Punkt(111))
             Bereich11.AddPoint(Punkt(112))
             Bereich11.AddPoint(Punkt(113))
-            psiDetail.CreateHeatArea(Bereich11, M3, False, eMeshDensity.middle, False)
+            psiDetail.CreateHeatArea(Bereich11, M3, False, eMeshDensity.Normal, False)
 
             ' The outer boundary is the single straight outer face from 101 to 102.
             Dim Bereich12 As New CyMath.Geo2D.Poly2
@@ -460,23 +460,23 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich13.AddPoint(Punkt(10))
             Bereich13.AddPoint(Punkt(50))
 
-            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim Bereich14 As New CyMath.Geo2D.Poly2
             Bereich14.AddPoint(Punkt(91))
             Bereich14.AddPoint(Punkt(20))
             Bereich14.AddPoint(Punkt(25))
 
-            psiDetail.CreateHeatBoundary(BoundaryType.inside, Bereich14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetail.CreateHeatBoundary(BoundaryType.InnerPart1DGlazing, Bereich14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             psiDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
 
             Select Case Bauen_Berechnungsart
                 Case 0
-                    psiDetail.CalculationType = eCalculationType.psiValue
+                    psiDetail.CalculationType = eCalculationType.CalcPsi
                 Case 1
-                    psiDetail.CalculationType = eCalculationType.psiValue
+                    psiDetail.CalculationType = eCalculationType.CalcPsi
                 Case 2
-                    psiDetail.CalculationType = eCalculationType.fRSI
+                    psiDetail.CalculationType = eCalculationType.CalculateF
             End Select
 
             If Bauen_Berechnungsart = 0 Or Bauen_Berechnungsart = 1 Then Masskette_einfuegen(psiDetail, Punkt(221), Punkt(220), -0.3, "AAW")

@@ -264,14 +264,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialbereich.AddPoint(Punkt(14))
             Materialbereich.AddPoint(Punkt(24))
             Materialbereich.AddPoint(Punkt(25))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(1), False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(1), False, eMeshDensity.Normal, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(33))
             Materialbereich.AddPoint(Punkt(32))
             Materialbereich.AddPoint(Punkt(42))
             Materialbereich.AddPoint(Punkt(43))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(2), False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(2), False, eMeshDensity.Coarse, False)
 
             Call Daemmung_einfuegen(PsiThermView, Punkt(33), Punkt(43), Punkt(32), Punkt(42))
 
@@ -283,21 +283,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialbereich.AddPoint(Punkt(53))
             ' Material 5 fills four strips and material 6 fills one, all in the column from x = 0
             ' to Breite.
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(60))
             Materialbereich.AddPoint(Punkt(61))
             Materialbereich.AddPoint(Punkt(62))
             Materialbereich.AddPoint(Punkt(63))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(70))
             Materialbereich.AddPoint(Punkt(71))
             Materialbereich.AddPoint(Punkt(72))
             Materialbereich.AddPoint(Punkt(73))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(6), False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(6), False, eMeshDensity.Fine, False)
 
             Call Daemmung_einfuegen(PsiThermView, Punkt(70), Punkt(73), Punkt(71), Punkt(72))
 
@@ -306,28 +306,28 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialbereich.AddPoint(Punkt(81))
             Materialbereich.AddPoint(Punkt(82))
             Materialbereich.AddPoint(Punkt(83))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(90))
             Materialbereich.AddPoint(Punkt(91))
             Materialbereich.AddPoint(Punkt(92))
             Materialbereich.AddPoint(Punkt(93))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(5), False, eMeshDensity.Normal, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(100))
             Materialbereich.AddPoint(Punkt(101))
             Materialbereich.AddPoint(Punkt(102))
             Materialbereich.AddPoint(Punkt(103))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(4), False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(4), False, eMeshDensity.Coarse, False)
 
             Materialbereich = New Geo2D.Poly2
             Materialbereich.AddPoint(Punkt(110))
             Materialbereich.AddPoint(Punkt(111))
             Materialbereich.AddPoint(Punkt(112))
             Materialbereich.AddPoint(Punkt(113))
-            PsiThermView.CreateHeatArea(Materialbereich, Materialien(3), False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Materialbereich, Materialien(3), False, eMeshDensity.Normal, False)
 
             '--------------------------------------------------------------------------------------------------------
             '#################################################
@@ -340,7 +340,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kanten_Randbedingung.AddPoint(Punkt(101))
             Kanten_Randbedingung.AddPoint(Punkt(102))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.outside, Kanten_Randbedingung, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeTemperature, Kanten_Randbedingung, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Der Innenrandbedingung bis zum Abschluss einfügen
             Kanten_Randbedingung = New Geo2D.Poly2
@@ -352,14 +352,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Kanten_Randbedingung.AddPoint(Punkt(10))
             Kanten_Randbedingung.AddPoint(Punkt(50))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeBoundary, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Kanten_Randbedingung = New Geo2D.Poly2
             Kanten_Randbedingung.AddPoint(Punkt(91))
             Kanten_Randbedingung.AddPoint(Punkt(20))
             Kanten_Randbedingung.AddPoint(Punkt(25))
 
-            PsiThermView.CreateHeatBoundary(BoundaryType.inside, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermView.CreateHeatBoundary(BoundaryType.eTypeBoundary, Kanten_Randbedingung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '#################################################
             'Die Wirkunglänge, die mit den beiden Rechenräumen zusammenhängen, wird eingegeben
@@ -369,9 +369,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart
             Select Case Berechnungsart
                 Case 0, 1 'Ohne Anschlusselemente, Jahresbilanz
-                    PsiThermView.CalculationType = eCalculationType.psiValue
+                    PsiThermView.CalculationType = eCalculationType.E_Psi_Temp
                 Case 2 'Ohne Anschlusselemente, April bis Oktober
-                    PsiThermView.CalculationType = eCalculationType.fRSI
+                    PsiThermView.CalculationType = eCalculationType.E_OhneAnschlusselemente
                 Case Else
             End Select
 

@@ -86,7 +86,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(2))
             HeatPoly.AddPoint(Punkt(3))
             HeatPoly.AddPoint(Punkt(4))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Daemmung, False, eMeshDensity.gross)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Daemmung, False, eMeshDensity.Coarse)
 
             '*** Fläche 3 Stahlbetonstütze ***
             HeatPoly = New Poly2
@@ -96,7 +96,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(23))
             HeatPoly.AddPoint(Punkt(24))
             HeatPoly.AddPoint(Punkt(25))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Stahlbeton, False, eMeshDensity.middle)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Stahlbeton, False, eMeshDensity.Medium)
 
             '*** Dämmung ***
             Daemmung_einfuegen(HeatArea, Punkt(21), Punkt(20), Punkt(22))
@@ -118,7 +118,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(41))
             HeatPoly.AddPoint(Punkt(42))
             HeatPoly.AddPoint(Punkt(43))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Fenster, False, eMeshDensity.middle, True)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Fenster, False, eMeshDensity.Medium, True)
 
 
             '*** Fläche 5 Innneputz obere rechte Ecke***
@@ -129,7 +129,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(53))
             HeatPoly.AddPoint(Punkt(54))
             HeatPoly.AddPoint(Punkt(55))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.gross, True)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.Coarse, True)
 
             '*** Fläche 6 Innneputz untere rechte Ecke ***
             HeatPoly = New Poly2
@@ -139,7 +139,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(63))
             HeatPoly.AddPoint(Punkt(64))
             HeatPoly.AddPoint(Punkt(65))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.gross, True)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.Coarse, True)
 
             '********************* Randbedingungen anlegen
             '*** Randbedingung 1 außen ***
@@ -170,9 +170,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Item data other than 0, 1 or 2 leaves CalculationType as CreatePsiThermView set
                 ' it.
                 Case 0, 1 'Berechnungsart UPsi
-                    HeatArea.CalculationType = eCalculationType.psiValue
+                    HeatArea.CalculationType = eCalculationType.bothPsiAndU
                 Case 2 'Berechnungsart UPsi
-                    HeatArea.CalculationType = eCalculationType.fRSI
+                    HeatArea.CalculationType = eCalculationType.bothPsiAndU_InpFromPsiValue
             End Select
 
             '** Masseketten **
@@ -465,7 +465,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(2))
             HeatPoly.AddPoint(Punkt(3))
             HeatPoly.AddPoint(Punkt(4))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Daemmung, False, eMeshDensity.gross)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Daemmung, False, eMeshDensity.Coarse)
 
             '*** Fläche 3 Stahlbetonstütze ***
             HeatPoly = New Poly2
@@ -473,7 +473,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(11))
             HeatPoly.AddPoint(Punkt(12))
             HeatPoly.AddPoint(Punkt(13))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Stahlbeton, False, eMeshDensity.middle)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Stahlbeton, False, eMeshDensity.Medium)
 
             '*** Dämmung ***
             Daemmung_einfuegen(HeatArea, Punkt(13), Punkt(10), Punkt(12))
@@ -494,7 +494,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(41))
             HeatPoly.AddPoint(Punkt(42))
             HeatPoly.AddPoint(Punkt(43))
-            HeatArea.CreateHeatArea(HeatPoly, Material_unbeheizt, False, eMeshDensity.tenuous, True)
+            HeatArea.CreateHeatArea(HeatPoly, Material_unbeheizt, False, eMeshDensity.Fine, True)
             ' Unlike the other calls, this one passes four points: all corners of area 40–43.
             Daemmung_einfuegen(HeatArea, Punkt(40), Punkt(41), Punkt(43), Punkt(42))
 
@@ -504,7 +504,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(51))
             HeatPoly.AddPoint(Punkt(52))
             HeatPoly.AddPoint(Punkt(53))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Fenster, False, eMeshDensity.middle, True)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Fenster, False, eMeshDensity.Medium, True)
 
             '*** Fläche 6 Innneputz untere rechte Ecke ***
             HeatPoly = New Poly2
@@ -512,7 +512,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(61))
             HeatPoly.AddPoint(Punkt(62))
             HeatPoly.AddPoint(Punkt(63))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.gross, True)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.Coarse, True)
 
             '*** Fläche 6 Innneputz untere rechte Ecke ***
             HeatPoly = New Poly2
@@ -520,7 +520,7 @@ Partial Public Class Form_Waermebruecke_bauen
             HeatPoly.AddPoint(Punkt(71))
             HeatPoly.AddPoint(Punkt(72))
             HeatPoly.AddPoint(Punkt(73))
-            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.gross, True)
+            HeatArea.CreateHeatArea(HeatPoly, Material_Putz, True, eMeshDensity.Coarse, True)
 
             '********************* Randbedingungen anlegen
             '*** Randbedingung 1 außen ***
@@ -551,9 +551,9 @@ Partial Public Class Form_Waermebruecke_bauen
             '******************** Berechnungsart einstellen (Psi/U)
             Select Case Berechnungsart
                 Case 0, 1 'Berechnungsart UPsi
-                    HeatArea.CalculationType = eCalculationType.psiValue
+                    HeatArea.CalculationType = eCalculationType.bothPsiAndU
                 Case 2 'Berechnungsart UPsi
-                    HeatArea.CalculationType = eCalculationType.fRSI
+                    HeatArea.CalculationType = eCalculationType.bothPsiAndU_InpFromPsiValue
             End Select
 
             '** Masseketten **

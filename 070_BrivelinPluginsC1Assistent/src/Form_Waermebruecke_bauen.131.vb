@@ -275,7 +275,7 @@ Partial Public Class Form_Waermebruecke_bauen
             meshellipticBridge.AddPoint(Punkt(4))
             meshellipticBridge.AddPoint(Punkt(5))
 
-            iDetail.CreateHeatArea(meshellipticBridge, Estrich_Verbund, False, eMeshDensity.gross, False)
+            iDetail.CreateHeatArea(meshellipticBridge, Estrich_Verbund, False, eMeshDensity.Coarse, False)
 
 
             ' ' Mauerwerk
@@ -286,7 +286,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement.AddPoint(Punkt(12))
             Fuellelement.AddPoint(Punkt(13))
 
-            iDetail.CreateHeatArea(Fuellelement, Ziegel, False, eMeshDensity.tenuous, False)
+            iDetail.CreateHeatArea(Fuellelement, Ziegel, False, eMeshDensity.Dense, False)
 
 
             Dim Fuellelement2 As New Poly2
@@ -296,7 +296,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement2.AddPoint(Punkt(22))
             Fuellelement2.AddPoint(Punkt(23))
 
-            iDetail.CreateHeatArea(Fuellelement2, Estrich, False, eMeshDensity.tenuous, False)
+            iDetail.CreateHeatArea(Fuellelement2, Estrich, False, eMeshDensity.Dense, False)
 
             Daemmung_einfuegen(iDetail, Punkt(23), Punkt(20), Punkt(22))
 
@@ -310,7 +310,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement3.AddPoint(Punkt(32))
             Fuellelement3.AddPoint(Punkt(33))
 
-            iDetail.CreateHeatArea(Fuellelement3, Aufbeton, False, eMeshDensity.gross, False)
+            iDetail.CreateHeatArea(Fuellelement3, Aufbeton, False, eMeshDensity.Coarse, False)
 
             'Erdreich - Materialfeld links
             Dim U_Wert As New Poly2
@@ -319,7 +319,7 @@ Partial Public Class Form_Waermebruecke_bauen
             U_Wert.AddPoint(Punkt(52))
             U_Wert.AddPoint(Punkt(53))
 
-            iDetail.CreateHeatArea(U_Wert, Estrich_vor_IW, False, eMeshDensity.tenuous, False)
+            iDetail.CreateHeatArea(U_Wert, Estrich_vor_IW, False, eMeshDensity.Dense, False)
 
 
             'Verbund
@@ -331,7 +331,7 @@ Partial Public Class Form_Waermebruecke_bauen
             mesh_elliBridge1.AddPoint(Punkt(62))
             mesh_elliBridge1.AddPoint(Punkt(63))
 
-            iDetail.CreateHeatArea(mesh_elliBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.middle, False)
+            iDetail.CreateHeatArea(mesh_elliBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.Medium, False)
 
             Daemmung_einfuegen(iDetail, Punkt(60), Punkt(63), Punkt(61), Punkt(62))
 
@@ -345,7 +345,7 @@ Partial Public Class Form_Waermebruecke_bauen
             mesh_elliBridge2.AddPoint(Punkt(67))
             mesh_elliBridge2.AddPoint(Punkt(68))
 
-            iDetail.CreateHeatArea(mesh_elliBridge2, Ziegel, False, eMeshDensity.middle, False)
+            iDetail.CreateHeatArea(mesh_elliBridge2, Ziegel, False, eMeshDensity.Medium, False)
 
             ' Erdreich
             Dim Erdreich As New Poly2
@@ -355,7 +355,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Erdreich.AddPoint(Punkt(72))
             Erdreich.AddPoint(Punkt(73))
 
-            iDetail.CreateHeatArea(Erdreich, Aufbeton_vor_IW, False, eMeshDensity.tenuous, False)
+            iDetail.CreateHeatArea(Erdreich, Aufbeton_vor_IW, False, eMeshDensity.Dense, False)
 
             Daemmung_einfuegen(iDetail, Punkt(71), Punkt(70), Punkt(72), Punkt(73))
 
@@ -368,7 +368,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellverbund.AddPoint(Punkt(82))
             Fuellverbund.AddPoint(Punkt(83))
 
-            iDetail.CreateHeatArea(Fuellverbund, Ziegel, False, eMeshDensity.middle, False)
+            iDetail.CreateHeatArea(Fuellverbund, Ziegel, False, eMeshDensity.Medium, False)
 
             'Aufbeton_vor_IW 85-88
 
@@ -379,7 +379,7 @@ Partial Public Class Form_Waermebruecke_bauen
             mesh_ellipticBridge1.AddPoint(Punkt(87))
             mesh_ellipticBridge1.AddPoint(Punkt(88))
 
-            iDetail.CreateHeatArea(mesh_ellipticBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.middle, False)
+            iDetail.CreateHeatArea(mesh_ellipticBridge1, Aufbeton_vor_IW_U, False, eMeshDensity.Medium, False)
 
             Daemmung_einfuegen(iDetail, Punkt(85), Punkt(88), Punkt(86), Punkt(87))
 
@@ -392,7 +392,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fuellelement4.AddPoint(Punkt(92))
             Fuellelement4.AddPoint(Punkt(93))
 
-            iDetail.CreateHeatArea(Fuellelement4, Estrich_vor_IW_U, False, eMeshDensity.gross, False)
+            iDetail.CreateHeatArea(Fuellelement4, Estrich_vor_IW_U, False, eMeshDensity.Coarse, False)
 
             'Randbedingungen
 
@@ -408,7 +408,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ausenluft1.AddPoint(Punkt(30))
             Ausenluft1.AddPoint(Punkt(92))
 
-            iDetail.CreateHeatBoundary(BoundaryType.outside, Ausenluft1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.ExternalAir, Ausenluft1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Außenluft rechts
 
@@ -419,7 +419,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Ausenluft2.AddPoint(Punkt(72))
             Ausenluft2.AddPoint(Punkt(73))
 
-            iDetail.CreateHeatBoundary(BoundaryType.outside, Ausenluft2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.ExternalAir, Ausenluft2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'Innenluft oben
 
@@ -430,7 +430,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenluft.AddPoint(Punkt(0))
             Innenluft.AddPoint(Punkt(1))
 
-            iDetail.CreateHeatBoundary(BoundaryType.inside, Innenluft, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.Interior, Innenluft, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
 
             'Innenluft unten innen
@@ -440,7 +440,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenluft1.AddPoint(Punkt(0))
             Innenluft1.AddPoint(Punkt(5))
 
-            iDetail.CreateHeatBoundary(BoundaryType.inside, Innenluft1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            iDetail.CreateHeatBoundary(BoundaryType.Interior, Innenluft1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'U-Wert links
 
@@ -461,9 +461,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Selection value 2 gives Group, and 0 or 1 give Temperature. Any other value
                 ' leaves CalculationType as created and also skips the dimension chains below.
                 Case 2
-                    iDetail.CalculationType = eCalculationType.fRSI
+                    iDetail.CalculationType = eCalculationType.Group
                 Case 0, 1
-                    iDetail.CalculationType = eCalculationType.psiValue
+                    iDetail.CalculationType = eCalculationType.Temperature
             End Select
 
             'Maßketten
@@ -523,7 +523,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' A Typ not listed leaves every value at its default (empty colour, Nothing text, zeros,
         ' default bndType), and the boundary is still created.
         Select Case Typ
-            Case RBTyp.Aussenwand_Aussen
+            Case RBTyp.Aussenluft
                 ' Alpha is set explicitly. The two DarkViolet entries use 150 and so draw
                 ' semi-transparent.
                 Farbe = Color.FromArgb(255, Color.DarkBlue)
@@ -532,15 +532,15 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.04
                 f_Temp = -5
                 f_Rs = 0.04
-                bndType = BoundaryType.outside
-            Case RBTyp.Aussenwand_Innen
+                bndType = BoundaryType.ExternalAir
+            Case RBTyp.Innenluft
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Außenwand (Innen)"
                 Psi_Temp = 20
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
+                bndType = BoundaryType.InternalAir
             Case RBTyp.Bodenplatte_aussen
                 Farbe = Color.FromArgb(255, Color.DarkRed)
                 Text = "Bodenplatte (Außen)"
@@ -548,7 +548,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0
                 f_Temp = 10
                 f_Rs = 0
-                bndType = BoundaryType.earth
+                bndType = BoundaryType.Ground
             Case RBTyp.Bodenplatte_innen
                 Farbe = Color.FromArgb(255, Color.OrangeRed)
                 Text = "Bodenplatte (Innen)"
@@ -556,39 +556,39 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.17
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
-            Case RBTyp.Innenwand_Bodenplatte_Aussen
+                bndType = BoundaryType.InternalAir
+            Case RBTyp.Innenwand_auf_Bodenplatte_aussen
                 Farbe = Color.FromArgb(255, Color.DarkRed)
                 Text = "Innenwand auf Bodenplatte (Außen)"
                 Psi_Temp = 5
                 Psi_Rs = 0
                 f_Temp = 10
                 f_Rs = 0
-                bndType = BoundaryType.earth
-            Case RBTyp.Innenwand_Bodenplatte_Innen
+                bndType = BoundaryType.Ground
+            Case RBTyp.Innenwand_auf_Bodenplatte_innen
                 Farbe = Color.FromArgb(255, Color.OrangeRed)
                 Text = "Innenwand auf Bodenplatte (Innen)"
                 Psi_Temp = 20
                 Psi_Rs = 0.17
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
-            Case RBTyp.Wand_Erdreich_Aussen
+                bndType = BoundaryType.InternalAir
+            Case RBTyp.Wand_zum_Erdreich_aussen
                 Farbe = Color.FromArgb(255, Color.MediumVioletRed)
                 Text = "Wand zum Erdreich (Einbindung > 1m) (Außen)"
                 Psi_Temp = 5
                 Psi_Rs = 0
                 f_Temp = 0
                 f_Rs = 0
-                bndType = BoundaryType.earth
-            Case RBTyp.Wand_Erdreich_Innen
+                bndType = BoundaryType.Ground
+            Case RBTyp.Wand_zum_Erdreich_innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Wand zum Erdreich (Einbindung > 1m) (Innen)"
                 Psi_Temp = 20
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
+                bndType = BoundaryType.InternalAir
             Case RBTyp.Kellerdecke_unbeheizt_aussen
                 Farbe = Color.FromArgb(255, 0, 200, 0)
                 Text = "Kellerdecke zum unbeheiztem Keller (Außen)"
@@ -596,7 +596,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.17
                 f_Temp = 10
                 f_Rs = 0.17
-                bndType = BoundaryType.outside
+                bndType = BoundaryType.ExternalAir
             Case RBTyp.Kellerdecke_unbeheizt_innen
                 Farbe = Color.FromArgb(255, Color.OrangeRed)
                 Text = "Kellerdecke zum unbeheiztem Keller (Innen)"
@@ -604,23 +604,23 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.17
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
-            Case RBTyp.Wand_unbeheizt_Aussen
+                bndType = BoundaryType.InternalAir
+            Case RBTyp.Wand_zum_unbeheizten_Keller_aussen
                 Farbe = Color.FromArgb(255, Color.DarkGreen)
                 Text = "Wand zum unbeheiztem Keller (Außen)"
                 Psi_Temp = 5
                 Psi_Rs = 0.13
                 f_Temp = 10
                 f_Rs = 0.13
-                bndType = BoundaryType.outside
-            Case RBTyp.Wand_unbeheizt_Innen
+                bndType = BoundaryType.ExternalAir
+            Case RBTyp.Wand_zum_unbeheizten_Keller_innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Wand zum unbeheiztem Keller (Innen)"
                 Psi_Temp = 20
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
+                bndType = BoundaryType.InternalAir
             Case RBTyp.Tuer_Fenster_aussen
                 Farbe = Color.FromArgb(255, Color.DarkBlue)
                 Text = "Tür/Fenster (Außen)"
@@ -628,7 +628,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.04
                 f_Temp = -5
                 f_Rs = 0.04
-                bndType = BoundaryType.outside
+                bndType = BoundaryType.ExternalAir
             Case RBTyp.Tuer_Fenster_innen
                 Farbe = Color.FromArgb(255, Color.DarkOrange)
                 Text = "Tür/Fenster (Innen)"
@@ -636,47 +636,47 @@ Partial Public Class Form_Waermebruecke_bauen
                 Psi_Rs = 0.13
                 f_Temp = 20
                 f_Rs = 0.13
-                bndType = BoundaryType.inside
-            Case RBTyp.Geschossdecke_unbeheizter_Dachraum_Aussen
+                bndType = BoundaryType.InternalAir
+            Case RBTyp.Obere_Decke_beheizt_Dach_unbeheizt_aussen
                 Farbe = Color.FromArgb(255, Color.Magenta)
                 Text = "Obere Geschossdecke (Dachraum unbeheizt) (Außen)"
                 Psi_Temp = 0
                 Psi_Rs = 0.1
                 f_Temp = -5
                 f_Rs = 0.1
-                bndType = BoundaryType.outside
-            Case RBTyp.Geschossdecke_unbeheizter_Dachraum_Innen
+                bndType = BoundaryType.ExternalAir
+            Case RBTyp.Obere_Decke_beheizt_Dach_unbeheizt_innen
                 Farbe = Color.FromArgb(150, Color.DarkViolet)
                 Text = "Obere Geschossdecke (Dachraum unbeheizt) (Innen)"
                 Psi_Temp = 20
                 Psi_Rs = 0.1
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
-            Case RBTyp.Dach_Aussen
+                bndType = BoundaryType.InternalAir
+            Case RBTyp.Oberstes_Geschoss_Dach_als_Systemgrenze_aussen
                 Farbe = Color.FromArgb(255, Color.Blue)
                 Text = "Dach (als Systemgrenze) (Außen)"
                 Psi_Temp = -5
                 Psi_Rs = 0.1
                 f_Temp = -5
                 f_Rs = 0.04
-                bndType = BoundaryType.outside
-            Case RBTyp.Dach_Innen
+                bndType = BoundaryType.ExternalAir
+            Case RBTyp.Oberstes_Geschoss_Dach_als_Systemgrenze_innen
                 Farbe = Color.FromArgb(150, Color.DarkViolet)
                 Text = "Dach (als Systemgrenze) (Innen)"
                 Psi_Temp = 20
                 Psi_Rs = 0.1
                 f_Temp = 20
                 f_Rs = 0.25
-                bndType = BoundaryType.inside
-            Case RBTyp.Erdreich_Spezial
+                bndType = BoundaryType.InternalAir
+            Case RBTyp.Erdreich
                 Farbe = Color.FromArgb(255, Color.MediumVioletRed)
                 Text = "Erdreich"
                 Psi_Temp = 7.5
                 Psi_Rs = 0
                 f_Temp = 0
                 f_Rs = 0
-                bndType = BoundaryType.earth
+                bndType = BoundaryType.Ground
         End Select
 
         detail.CreateHeatBoundary(bndType, poly, Farbe, Text, Psi_Temp, Psi_Rs, f_Temp, f_Rs)

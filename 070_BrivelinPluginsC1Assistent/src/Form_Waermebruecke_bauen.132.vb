@@ -37,6 +37,20 @@ Partial Public Class Form_Waermebruecke_bauen
         Dach_Aussen = 17
         Dach_Innen = 18
         Erdreich_Spezial = 19
+        ' The kinds that Randbedingung_setzen names
+        Aussenluft = 20
+        Erdreich = 21
+        Innenluft = 22
+        Innenwand_auf_Bodenplatte_aussen = 23
+        Innenwand_auf_Bodenplatte_innen = 24
+        Obere_Decke_beheizt_Dach_unbeheizt_aussen = 25
+        Obere_Decke_beheizt_Dach_unbeheizt_innen = 26
+        Oberstes_Geschoss_Dach_als_Systemgrenze_aussen = 27
+        Oberstes_Geschoss_Dach_als_Systemgrenze_innen = 28
+        Wand_zum_Erdreich_aussen = 29
+        Wand_zum_Erdreich_innen = 30
+        Wand_zum_unbeheizten_Keller_aussen = 31
+        Wand_zum_unbeheizten_Keller_innen = 32
     End Enum
 
     ''' <summary>

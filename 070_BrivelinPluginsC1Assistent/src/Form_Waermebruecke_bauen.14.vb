@@ -52,21 +52,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich.AddPoint(Punkt(6))
             Bereich.AddPoint(Punkt(5))
             Material_AEC = Auswahl_Material(1).AecMaterial
-            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.middle, False)
+            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eMedium, False)
             Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(2))
             Bereich.AddPoint(Punkt(3))
             Bereich.AddPoint(Punkt(7))
             Bereich.AddPoint(Punkt(6))
             Material_AEC = Auswahl_Material(2).AecMaterial
-            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
             Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(3))
             Bereich.AddPoint(Punkt(4))
             Bereich.AddPoint(Punkt(10))
             Bereich.AddPoint(Punkt(8))
             Material_AEC = Auswahl_Material(3).AecMaterial
-            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
             Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(8))
             Bereich.AddPoint(Punkt(9))
@@ -74,7 +74,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Punkt(10).
             Bereich.AddPoint(Punkt(10))
             Material_AEC = Auswahl_Material(6).AecMaterial
-            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
             ' The first three zones in both branches are identical. Only the last, large zone
             ' differs: variants 0 and 1 use Auswahl_Material(0) with the third argument True, and
             ' variant 2 uses Auswahl_Material(8) with False.
@@ -86,21 +86,21 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bereich.AddPoint(Punkt(16))
                     Bereich.AddPoint(Punkt(17))
                     Material_AEC = Auswahl_Material(6).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
                     Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(10))
                     Bereich.AddPoint(Punkt(11))
                     Bereich.AddPoint(Punkt(15))
                     Bereich.AddPoint(Punkt(14))
                     Material_AEC = Auswahl_Material(6).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
                     Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(14))
                     Bereich.AddPoint(Punkt(18))
                     Bereich.AddPoint(Punkt(19))
                     Bereich.AddPoint(Punkt(16))
                     Material_AEC = Auswahl_Material(7).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
                     Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(20))
                     Bereich.AddPoint(Punkt(24))
@@ -113,7 +113,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     ' instead of Punkt(21).
                     Bereich.AddPoint(Punkt(21))
                     Material_AEC = Auswahl_Material(0).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, True, eMeshDensity.veryTenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, True, eMeshDensity.eUltra, False)
                 Case 2
                     Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(7))
@@ -121,21 +121,21 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bereich.AddPoint(Punkt(16))
                     Bereich.AddPoint(Punkt(17))
                     Material_AEC = Auswahl_Material(6).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
                     Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(10))
                     Bereich.AddPoint(Punkt(11))
                     Bereich.AddPoint(Punkt(15))
                     Bereich.AddPoint(Punkt(14))
                     Material_AEC = Auswahl_Material(6).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
                     Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(14))
                     Bereich.AddPoint(Punkt(18))
                     Bereich.AddPoint(Punkt(19))
                     Bereich.AddPoint(Punkt(16))
                     Material_AEC = Auswahl_Material(7).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
 
                     Bereich = New Torvolio.CyMath.Geo2D.Poly2
                     Bereich.AddPoint(Punkt(21))
@@ -147,7 +147,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bereich.AddPoint(Punkt(15))
                     Bereich.AddPoint(Punkt(11))
                     Material_AEC = Auswahl_Material(8).AecMaterial
-                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.veryTenuous, False)
+                    Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eUltra, False)
 
             End Select
             Bereich = New Torvolio.CyMath.Geo2D.Poly2
@@ -156,21 +156,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich.AddPoint(Punkt(29))
             Bereich.AddPoint(Punkt(28))
             Material_AEC = Auswahl_Material(5).AecMaterial
-            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.middle, False)
+            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eMedium, False)
             Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(28))
             Bereich.AddPoint(Punkt(5))
             Bereich.AddPoint(Punkt(17))
             Bereich.AddPoint(Punkt(30))
             Material_AEC = Auswahl_Material(5).AecMaterial
-            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
             Bereich = New Torvolio.CyMath.Geo2D.Poly2
             Bereich.AddPoint(Punkt(27))
             Bereich.AddPoint(Punkt(29))
             Bereich.AddPoint(Punkt(30))
             Bereich.AddPoint(Punkt(31))
             Material_AEC = Auswahl_Material(4).AecMaterial
-            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.tenuous, False)
+            Psi_Ansicht.CreateHeatArea(Bereich, Material_AEC, False, eMeshDensity.eHigh, False)
             'Randbedingungen
             Select Case Auswahl_Berechungsart_Index
                 Case 0
@@ -178,22 +178,22 @@ Partial Public Class Form_Waermebruecke_bauen
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(4))
                     Konturpunkt.AddPoint(Punkt(21))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.adiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eAdiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(21))
                     Konturpunkt.AddPoint(Punkt(11))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.earth, Konturpunkt, RB_Erdreich_2_Farbe, RB_Erdreich_2_Text, RB_Erdreich_2_Psi_Temp, RB_Erdreich_2_Psi_Rs, RB_Erdreich_2_f_Temp, RB_Erdreich_2_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTerrain, Konturpunkt, RB_Erdreich_2_Farbe, RB_Erdreich_2_Text, RB_Erdreich_2_Psi_Temp, RB_Erdreich_2_Psi_Rs, RB_Erdreich_2_f_Temp, RB_Erdreich_2_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(1))
                     Konturpunkt.AddPoint(Punkt(26))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(26))
                     Konturpunkt.AddPoint(Punkt(31))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     ' The terrain edge follows the polyline 11-15-18-19, so the point order must
                     ' trace the ground contour without jumping.
@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Konturpunkt.AddPoint(Punkt(15))
                     Konturpunkt.AddPoint(Punkt(18))
                     Konturpunkt.AddPoint(Punkt(19))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.earth, Konturpunkt, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTerrain, Konturpunkt, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
                     ' Each section reads Wirkungslaenge(1) to (3) in the same order as the labels
                     ' U1 to U3.
@@ -216,24 +216,24 @@ Partial Public Class Form_Waermebruecke_bauen
                     Konturpunkt.AddPoint(Punkt(4))
                     Konturpunkt.AddPoint(Punkt(21))
                     Konturpunkt.AddPoint(Punkt(20))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.adiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eAdiabat, Konturpunkt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(1))
                     Konturpunkt.AddPoint(Punkt(26))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(26))
                     Konturpunkt.AddPoint(Punkt(31))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.inside, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTemperatureFixed, Konturpunkt, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                     ' In variant 2 the terrain boundary shrinks to the single edge
                     ' Punkt(24)-Punkt(25), and the adiabatic edge above takes in Punkt(20).
                     Konturpunkt = New Torvolio.CyMath.Geo2D.Poly2
                     Konturpunkt.AddPoint(Punkt(24))
                     Konturpunkt.AddPoint(Punkt(25))
-                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.earth, Konturpunkt, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                    Psi_Ansicht.CreateHeatBoundary(BoundaryType.eTerrain, Konturpunkt, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             End Select
 
@@ -241,9 +241,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' type.
             Select Case Auswahl_Berechungsart_Index
                 Case 0, 1
-                    Psi_Ansicht.CalculationType = eCalculationType.psiValue     'Berechnung Psi
+                    Psi_Ansicht.CalculationType = eCalculationType.eAbMessungenDifferenz     'Berechnung Psi
                 Case 2
-                    Psi_Ansicht.CalculationType = eCalculationType.fRSI           'Berechnung Psi Berechnung mit innenmaß
+                    Psi_Ansicht.CalculationType = eCalculationType.eAbInnenkontur           'Berechnung Psi Berechnung mit innenmaß
             End Select
             'Maßketten
             Masskette_einfuegen(Psi_Ansicht, Punkt(39), Punkt(38), -0.25, "AAW")

@@ -41,7 +41,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bauwerksaussenseite_Obergescoss.AddPoint(Punkt(2))
             Bauwerksaussenseite_Obergescoss.AddPoint(Punkt(9))
             Bauwerksaussenseite_Obergescoss.AddPoint(Punkt(8))
-            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obergescoss, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obergescoss, Auswahl_Material(1).AecMaterial, False, eMeshDensity.Standard, False)
 
             ' Adjacent areas reuse the same Punkt entries; here the edge 2–9 is shared with the
             ' area above. Moving one point in Detail_10_Abmessungen moves every area that uses it,
@@ -51,7 +51,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bauwerksaussenseite_Zwischelage.AddPoint(Punkt(3))
             Bauwerksaussenseite_Zwischelage.AddPoint(Punkt(10))
             Bauwerksaussenseite_Zwischelage.AddPoint(Punkt(9))
-            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Zwischelage, Auswahl_Material(2).AecMaterial, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Zwischelage, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Fine, False)
 
             Dim Bauwerksaussenseite_Untergeschoss As New Poly2
             Bauwerksaussenseite_Untergeschoss.AddPoint(Punkt(3))
@@ -60,14 +60,14 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Untergeschoss and Decke both use Auswahl_Material(3). Changing that selector changes
             ' both areas.
             Bauwerksaussenseite_Untergeschoss.AddPoint(Punkt(5))
-            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Untergeschoss, Auswahl_Material(3).AecMaterial, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Untergeschoss, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Standard, False)
 
             Dim Bauwerksaussenseite_Decke As New Poly2
             Bauwerksaussenseite_Decke.AddPoint(Punkt(5))
             Bauwerksaussenseite_Decke.AddPoint(Punkt(6))
             Bauwerksaussenseite_Decke.AddPoint(Punkt(12))
             Bauwerksaussenseite_Decke.AddPoint(Punkt(11))
-            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Decke, Auswahl_Material(3).AecMaterial, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Decke, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Standard, False)
 
             Dim Bauwerksaussenseite_Dachlatte As New Poly2
             Bauwerksaussenseite_Dachlatte.AddPoint(Punkt(10))
@@ -75,7 +75,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bauwerksaussenseite_Dachlatte.AddPoint(Punkt(19))
             Bauwerksaussenseite_Dachlatte.AddPoint(Punkt(36))
             ' The Dachlatte area uses the same selector (5) as Dämmung_1 and Dämmung_2.
-            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Dachlatte, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            PsiThermView.CreateHeatArea(Bauwerksaussenseite_Dachlatte, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Fine, False)
 
 
             ' Modus1 comes from the ItemData of the selected entry, not from SelectedIndex. A
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton.AddPoint(Punkt(14))
                     Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton.AddPoint(Punkt(15))
                     Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton.AddPoint(Punkt(8))
-                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton, Auswahl_Material(6).AecMaterial, False, eMeshDensity.tenuous, False)
+                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Fine, False)
 
                     Dim Luftschicht_Obere_Installationsebene_1 As New Poly2
                     Luftschicht_Obere_Installationsebene_1.AddPoint(Punkt(8))
@@ -99,7 +99,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Luftschicht_Obere_Installationsebene_1.AddPoint(Punkt(31))
                     ' The True flag is passed only for areas made from Auswahl_Material(0). Keep
                     ' the flag paired with that selector when adding further layers.
-                    PsiThermView.CreateHeatArea(Luftschicht_Obere_Installationsebene_1, Auswahl_Material(0).AecMaterial, True, eMeshDensity.tenuous, False)
+                    PsiThermView.CreateHeatArea(Luftschicht_Obere_Installationsebene_1, Auswahl_Material(0).AecMaterial, True, eMeshDensity.Fine, False)
 
                     Dim Bauwerksaussenseite_Obere_Installationsebene_Estrich As New Poly2
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(14))
@@ -108,14 +108,14 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(20))
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(18))
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(19))
-                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Estrich, Auswahl_Material(6).AecMaterial, False, eMeshDensity.tenuous, False)
+                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Estrich, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Fine, False)
 
                     Dim Luftschicht_Obere_Installationsebene_2 As New Poly2
                     Luftschicht_Obere_Installationsebene_2.AddPoint(Punkt(15))
                     Luftschicht_Obere_Installationsebene_2.AddPoint(Punkt(16))
                     Luftschicht_Obere_Installationsebene_2.AddPoint(Punkt(22))
                     Luftschicht_Obere_Installationsebene_2.AddPoint(Punkt(21))
-                    PsiThermView.CreateHeatArea(Luftschicht_Obere_Installationsebene_2, Auswahl_Material(0).AecMaterial, True, eMeshDensity.tenuous, False)
+                    PsiThermView.CreateHeatArea(Luftschicht_Obere_Installationsebene_2, Auswahl_Material(0).AecMaterial, True, eMeshDensity.Fine, False)
 
                     Dim Luftschicht_Untere_Installationsebene As New Poly2
                     Luftschicht_Untere_Installationsebene.AddPoint(Punkt(13))
@@ -126,7 +126,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Luftschicht_Untere_Installationsebene.AddPoint(Punkt(17))
                     Luftschicht_Untere_Installationsebene.AddPoint(Punkt(24))
                     Luftschicht_Untere_Installationsebene.AddPoint(Punkt(23))
-                    PsiThermView.CreateHeatArea(Luftschicht_Untere_Installationsebene, Auswahl_Material(0).AecMaterial, True, eMeshDensity.veryTenuous, False)
+                    PsiThermView.CreateHeatArea(Luftschicht_Untere_Installationsebene, Auswahl_Material(0).AecMaterial, True, eMeshDensity.Superfine, False)
 
                 ' Mode 2 keeps the outline of modes 0 and 1 but fills the air regions with solid
                 ' material. Stahlbeton runs to 17 and 31, Estrich to 16 and 22, and the lower
@@ -138,7 +138,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton.AddPoint(Punkt(14))
                     Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton.AddPoint(Punkt(17))
                     Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton.AddPoint(Punkt(31))
-                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton, Auswahl_Material(6).AecMaterial, False, eMeshDensity.tenuous, False)
+                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Stahlbeton, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Fine, False)
 
                     Dim Bauwerksaussenseite_Obere_Installationsebene_Estrich As New Poly2
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(14))
@@ -147,7 +147,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(20))
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(18))
                     Bauwerksaussenseite_Obere_Installationsebene_Estrich.AddPoint(Punkt(19))
-                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Estrich, Auswahl_Material(6).AecMaterial, False, eMeshDensity.tenuous, False)
+                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Obere_Installationsebene_Estrich, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Fine, False)
 
                     Dim Bauwerksaussenseite_Untere_Installationsebene As New Poly2
                     Bauwerksaussenseite_Untere_Installationsebene.AddPoint(Punkt(13))
@@ -158,7 +158,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Bauwerksaussenseite_Untere_Installationsebene.AddPoint(Punkt(17))
                     Bauwerksaussenseite_Untere_Installationsebene.AddPoint(Punkt(24))
                     Bauwerksaussenseite_Untere_Installationsebene.AddPoint(Punkt(23))
-                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Untere_Installationsebene, Auswahl_Material(7).AecMaterial, False, eMeshDensity.veryTenuous, False)
+                    PsiThermView.CreateHeatArea(Bauwerksaussenseite_Untere_Installationsebene, Auswahl_Material(7).AecMaterial, False, eMeshDensity.Superfine, False)
 
             End Select
 
@@ -170,19 +170,19 @@ Partial Public Class Form_Waermebruecke_bauen
             Bauwerksinnenseite_Dämmung_1.AddPoint(Punkt(26))
             Bauwerksinnenseite_Dämmung_1.AddPoint(Punkt(28))
             Bauwerksinnenseite_Dämmung_1.AddPoint(Punkt(27))
-            PsiThermView.CreateHeatArea(Bauwerksinnenseite_Dämmung_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+            PsiThermView.CreateHeatArea(Bauwerksinnenseite_Dämmung_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Standard, False)
             Dim Bauwerksinnenseite_Dämmung_2 As New Poly2
             Bauwerksinnenseite_Dämmung_2.AddPoint(Punkt(27))
             Bauwerksinnenseite_Dämmung_2.AddPoint(Punkt(8))
             Bauwerksinnenseite_Dämmung_2.AddPoint(Punkt(31))
             Bauwerksinnenseite_Dämmung_2.AddPoint(Punkt(30))
-            PsiThermView.CreateHeatArea(Bauwerksinnenseite_Dämmung_2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Bauwerksinnenseite_Dämmung_2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Coarse, False)
             Dim Bauwerksinnenseite_Dämmung_3 As New Poly2
             Bauwerksinnenseite_Dämmung_3.AddPoint(Punkt(26))
             Bauwerksinnenseite_Dämmung_3.AddPoint(Punkt(28))
             Bauwerksinnenseite_Dämmung_3.AddPoint(Punkt(30))
             Bauwerksinnenseite_Dämmung_3.AddPoint(Punkt(29))
-            PsiThermView.CreateHeatArea(Bauwerksinnenseite_Dämmung_3, Auswahl_Material(4).AecMaterial, False, eMeshDensity.gross, False)
+            PsiThermView.CreateHeatArea(Bauwerksinnenseite_Dämmung_3, Auswahl_Material(4).AecMaterial, False, eMeshDensity.Coarse, False)
 
             ' Boden außerhalb
             '-----------------
@@ -219,7 +219,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Erde.AddPoint(Punkt(8))
                     Erde.AddPoint(Punkt(21))
                     Erde.AddPoint(Punkt(20))
-                    PsiThermView.CreateHeatBoundary(BoundaryType.earth, Erde, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                    PsiThermView.CreateHeatBoundary(BoundaryType.Ground, Erde, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
                     ' U-value sections are created only in mode 0. U1 uses Wirkungslaenge(1) with
                     ' factor 1, and U2 uses Wirkungslaenge(2) with factor 0.6.
@@ -256,7 +256,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     Erde = New Poly2
                     Erde.AddPoint(Punkt(23))
                     Erde.AddPoint(Punkt(24))
-                    PsiThermView.CreateHeatBoundary(BoundaryType.earth, Erde, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                    PsiThermView.CreateHeatBoundary(BoundaryType.Ground, Erde, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             End Select
 
@@ -264,9 +264,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' replaced by solids, is set to a U-value calculation.
             Select Case Modus1
                 Case 0, 1
-                    PsiThermView.CalculationType = eCalculationType.psiValue
+                    PsiThermView.CalculationType = eCalculationType.Temperature
                 Case 2
-                    PsiThermView.CalculationType = eCalculationType.fRSI
+                    PsiThermView.CalculationType = eCalculationType.UValue
             End Select
 
             Select Case Modus1

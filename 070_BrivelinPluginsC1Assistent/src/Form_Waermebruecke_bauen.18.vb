@@ -32,7 +32,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Boden.AddPoint(Punkt(09))
             Boden.AddPoint(Punkt(08))
             Dim BodenMaterial As IAECMaterial = Auswahl_Material(1).AecMaterial
-            PsiThermDetail.CreateHeatArea(Boden, BodenMaterial, False, PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiThermDetail.CreateHeatArea(Boden, BodenMaterial, False, PlugIns.PsiTherm.eMeshDensity.VeryFine, False)
 
             'Fläche: Estrich + Mauerwerk
             Dim Estrich_Mauerwerk As New CyMath.Geo2D.Poly2
@@ -41,7 +41,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Estrich_Mauerwerk.AddPoint(Punkt(10))
             Estrich_Mauerwerk.AddPoint(Punkt(09))
             Dim Estrich_MauerwerkMaterial As IAECMaterial = Auswahl_Material(2).AecMaterial
-            PsiThermDetail.CreateHeatArea(Estrich_Mauerwerk, Estrich_MauerwerkMaterial, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(Estrich_Mauerwerk, Estrich_MauerwerkMaterial, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             'Fläche: Sperrschicht
             Dim Sperrschicht As New CyMath.Geo2D.Poly2
@@ -50,7 +50,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Sperrschicht.AddPoint(Punkt(07))
             Sperrschicht.AddPoint(Punkt(05))
             Dim SperrschichtMaterial As IAECMaterial = Auswahl_Material(3).AecMaterial
-            PsiThermDetail.CreateHeatArea(Sperrschicht, SperrschichtMaterial, False, PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiThermDetail.CreateHeatArea(Sperrschicht, SperrschichtMaterial, False, PlugIns.PsiTherm.eMeshDensity.VeryFine, False)
 
             'Fläche: Sperrschicht
             Dim Sperrschicht_U_Wert As New CyMath.Geo2D.Poly2
@@ -61,7 +61,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' This reuses material slot 3 from the first barrier area, so both parts, which meet
             ' at Punkt 05, always carry the same material.
             Dim Sperrschicht_U_WertMaterial As IAECMaterial = Auswahl_Material(3).AecMaterial
-            PsiThermDetail.CreateHeatArea(Sperrschicht_U_Wert, Sperrschicht_U_WertMaterial, False, PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiThermDetail.CreateHeatArea(Sperrschicht_U_Wert, Sperrschicht_U_WertMaterial, False, PlugIns.PsiTherm.eMeshDensity.VeryFine, False)
 
             'Fläche: Material 5
             Dim Flaeche_Material_5 As New CyMath.Geo2D.Poly2
@@ -70,7 +70,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_Material_5.AddPoint(Punkt(19))
             Flaeche_Material_5.AddPoint(Punkt(36))
             Dim Flaeche_Material_5Material As IAECMaterial = Auswahl_Material(5).AecMaterial
-            PsiThermDetail.CreateHeatArea(Flaeche_Material_5, Flaeche_Material_5Material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(Flaeche_Material_5, Flaeche_Material_5Material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             'Fläche: Material 6
             Dim Flaeche_Material_6_a As New CyMath.Geo2D.Poly2
@@ -79,7 +79,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_Material_6_a.AddPoint(Punkt(17))
             Flaeche_Material_6_a.AddPoint(Punkt(31))
             Dim Flaeche_Material_6_aMaterial As IAECMaterial = Auswahl_Material(6).AecMaterial
-            PsiThermDetail.CreateHeatArea(Flaeche_Material_6_a, Flaeche_Material_6_aMaterial, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(Flaeche_Material_6_a, Flaeche_Material_6_aMaterial, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             'Fläche: Material 6
             Dim Flaeche_Material_6_b As New CyMath.Geo2D.Poly2
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_Material_6_b.AddPoint(Punkt(18))
             Flaeche_Material_6_b.AddPoint(Punkt(19))
             Dim Flaeche_Material_6_bMaterial As IAECMaterial = Auswahl_Material(6).AecMaterial
-            PsiThermDetail.CreateHeatArea(Flaeche_Material_6_b, Flaeche_Material_6_bMaterial, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(Flaeche_Material_6_b, Flaeche_Material_6_bMaterial, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             'Fläche: Material 7
             Dim Flaeche_Material_7 As New CyMath.Geo2D.Poly2
@@ -99,7 +99,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_Material_7.AddPoint(Punkt(38))
             Flaeche_Material_7.AddPoint(Punkt(37))
             Dim Flaeche_Material_7Material As IAECMaterial = Auswahl_Material(7).AecMaterial
-            PsiThermDetail.CreateHeatArea(Flaeche_Material_7, Flaeche_Material_7Material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(Flaeche_Material_7, Flaeche_Material_7Material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             If Auswahl = 0 Then
 
@@ -117,7 +117,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' This is the same polygon as in the Auswahl = 2 branch. Only the material slot (0
                 ' here, 8 there) and the third argument (True here, False there) differ, so a
                 ' change to the outline must be made in both.
-                PsiThermDetail.CreateHeatArea(KellerRohDecke, KellerDeckeMaterial, True, PlugIns.PsiTherm.eMeshDensity.gross, False)
+                PsiThermDetail.CreateHeatArea(KellerRohDecke, KellerDeckeMaterial, True, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
 
             End If
             If Auswahl = 2 Then
@@ -133,7 +133,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 KellerRohDecke.AddPoint(Punkt(24))
                 KellerRohDecke.AddPoint(Punkt(23))
                 Dim KellerDeckeMaterial As IAECMaterial = Auswahl_Material(8).AecMaterial
-                PsiThermDetail.CreateHeatArea(KellerRohDecke, KellerDeckeMaterial, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+                PsiThermDetail.CreateHeatArea(KellerRohDecke, KellerDeckeMaterial, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
 
             End If
 
@@ -146,7 +146,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The base and perimeter insulation share slot 5 with the area of material 5, so one
             ' selection sets all three.
             Dim SockeldämmungMaterial = Auswahl_Material(5).AecMaterial
-            PsiThermDetail.CreateHeatArea(Sockeldämmung, SockeldämmungMaterial, False, PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiThermDetail.CreateHeatArea(Sockeldämmung, SockeldämmungMaterial, False, PlugIns.PsiTherm.eMeshDensity.VeryFine, False)
 
             'Fläche: Perimeterdämmung
             Dim Perimeterdämmung As New CyMath.Geo2D.Poly2
@@ -155,7 +155,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Perimeterdämmung.AddPoint(Punkt(31))
             Perimeterdämmung.AddPoint(Punkt(30))
             Dim PerimeterdämmungMaterial = Auswahl_Material(5).AecMaterial
-            PsiThermDetail.CreateHeatArea(Perimeterdämmung, PerimeterdämmungMaterial, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            PsiThermDetail.CreateHeatArea(Perimeterdämmung, PerimeterdämmungMaterial, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             'Fläche: Stahlbeton-rahmen
             Dim Stahlbetonrahmen As New CyMath.Geo2D.Poly2
@@ -164,7 +164,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Stahlbetonrahmen.AddPoint(Punkt(30))
             Stahlbetonrahmen.AddPoint(Punkt(29))
             Dim Stahlbeton_rahmenMaterial = Auswahl_Material(4).AecMaterial
-            PsiThermDetail.CreateHeatArea(Stahlbetonrahmen, Stahlbeton_rahmenMaterial, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            PsiThermDetail.CreateHeatArea(Stahlbetonrahmen, Stahlbeton_rahmenMaterial, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             'Raumluftgrenze: Innen (senkrecht)
             Dim RLG_Senkrecht As New CyMath.Geo2D.Poly2
@@ -172,13 +172,13 @@ Partial Public Class Form_Waermebruecke_bauen
             RLG_Senkrecht.AddPoint(Punkt(25))
             ' The indoor boundary is split at Punkt 25 into two edges with separate settings,
             ' RB_Innen_2 for the vertical edge and RB_Innen_3 for the edge from 25 to 29.
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, RLG_Senkrecht, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, RLG_Senkrecht, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Raumluftgrenze: Untere Kante Wärmedämmung
             Dim RLG_Waagerecht As New CyMath.Geo2D.Poly2
             RLG_Waagerecht.AddPoint(Punkt(25))
             RLG_Waagerecht.AddPoint(Punkt(29))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, RLG_Waagerecht, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, RLG_Waagerecht, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             If Auswahl = 0 Then
 
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Aussen_1.AddPoint(Punkt(20))
                 ' For Auswahl 0 the outdoor edge runs on past Punkt 12 through 11 to 20. For
                 ' Auswahl 2 it stops at 13, where the two-point ground edge 23 to 24 takes over.
-                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outdoor, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                 'Raumluftgrenze: Erdreich
                 Dim Erdreich_1 As New CyMath.Geo2D.Poly2
@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Erdreich_1.AddPoint(Punkt(20))
                 ' This ground edge starts at Punkt 38 and ends at Punkt 20, the point where the
                 ' outdoor edge above ends.
-                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.earth, Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Ground, Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
                 'U-Wert-Schnitt: 1
                 PsiThermDetail.CreateUValueSection(Punkt(32), Punkt(33), "U1", Wirkungslaenge(1), 1.0)
@@ -220,13 +220,13 @@ Partial Public Class Form_Waermebruecke_bauen
                 Aussen_1.AddPoint(Punkt(06))
                 Aussen_1.AddPoint(Punkt(12))
                 Aussen_1.AddPoint(Punkt(13))
-                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outdoor, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                 'Raumluftgrenze: Erdreich
                 Dim Erdreich_1 As New CyMath.Geo2D.Poly2
                 Erdreich_1.AddPoint(Punkt(23))
                 Erdreich_1.AddPoint(Punkt(24))
-                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.earth, Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Ground, Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             End If
 
@@ -236,11 +236,11 @@ Partial Public Class Form_Waermebruecke_bauen
                 Case 0, 1
 
                     'Berechnungsart
-                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.AxiPlanar
 
                 Case 2
 
-                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.Axisymmetric
 
             End Select
 

@@ -131,21 +131,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly1.AddPoint(Punkt(6))
             Poly1.AddPoint(Punkt(5))
             Dim Aec1 As Aec.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            PsiView.CreateHeatArea(Poly1, Aec1, False, Psi.eMeshDensity.middle, False)
+            PsiView.CreateHeatArea(Poly1, Aec1, False, Psi.eMeshDensity.Mw1_Normal, False)
             Dim Poly2 As New CyMath.Geo2D.Poly2
             Poly2.AddPoint(Punkt(2))
             Poly2.AddPoint(Punkt(3))
             Poly2.AddPoint(Punkt(7))
             Poly2.AddPoint(Punkt(6))
             Dim Aec2 As Aec.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            PsiView.CreateHeatArea(Poly2, Aec2, False, Psi.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(Poly2, Aec2, False, Psi.eMeshDensity.Mw3_Fein, False)
             Dim Poly3 As New CyMath.Geo2D.Poly2
             Poly3.AddPoint(Punkt(3))
             Poly3.AddPoint(Punkt(4))
             Poly3.AddPoint(Punkt(8))
             Poly3.AddPoint(Punkt(7))
             Dim Aec3 As Aec.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            PsiView.CreateHeatArea(Poly3, Aec3, False, Psi.eMeshDensity.middle, False)
+            PsiView.CreateHeatArea(Poly3, Aec3, False, Psi.eMeshDensity.Mw1_Normal, False)
             ' This zone takes material 3 from the selection, the same as the zone above it.
             Dim Poly4 As New CyMath.Geo2D.Poly2
             Poly4.AddPoint(Punkt(7))
@@ -153,21 +153,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly4.AddPoint(Punkt(21))
             Poly4.AddPoint(Punkt(12))
             Dim Aec4 As Aec.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            PsiView.CreateHeatArea(Poly4, Aec4, False, Psi.eMeshDensity.middle, False)
+            PsiView.CreateHeatArea(Poly4, Aec4, False, Psi.eMeshDensity.Mw1_Normal, False)
             Dim Poly5 As New CyMath.Geo2D.Poly2
             Poly5.AddPoint(Punkt(7))
             Poly5.AddPoint(Punkt(10))
             Poly5.AddPoint(Punkt(13))
             Poly5.AddPoint(Punkt(12))
             Dim Aec5 As Aec.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            PsiView.CreateHeatArea(Poly5, Aec5, False, Psi.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(Poly5, Aec5, False, Psi.eMeshDensity.Mw2_FeinNormal, False)
             Dim Poly6 As New CyMath.Geo2D.Poly2
             Poly6.AddPoint(Punkt(10))
             Poly6.AddPoint(Punkt(11))
             Poly6.AddPoint(Punkt(20))
             Poly6.AddPoint(Punkt(23))
             Dim Aec6 As Aec.Materials.IAECMaterial = Auswahl_Material(6).AecMaterial
-            PsiView.CreateHeatArea(Poly6, Aec6, False, Psi.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(Poly6, Aec6, False, Psi.eMeshDensity.Mw3_Fein, False)
             Dim Poly7 As New CyMath.Geo2D.Poly2
             Poly7.AddPoint(Punkt(19))
             Poly7.AddPoint(Punkt(11))
@@ -176,7 +176,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly7.AddPoint(Punkt(17))
             Poly7.AddPoint(Punkt(18))
             Dim Aec7 As Aec.Materials.IAECMaterial = Auswahl_Material(7).AecMaterial
-            PsiView.CreateHeatArea(Poly7, Aec7, False, Psi.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(Poly7, Aec7, False, Psi.eMeshDensity.Mw3_Fein, False)
             Dim Poly8 As New CyMath.Geo2D.Poly2
             Poly8.AddPoint(Punkt(14))
             Poly8.AddPoint(Punkt(15))
@@ -187,7 +187,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Only the index 0 zone is created with the True flag and a very coarse interaction
             ' mesh.
             Dim Aec8 As Aec.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
-            PsiView.CreateHeatArea(Poly8, Aec8, True, Psi.eMeshDensity.gross, False)
+            PsiView.CreateHeatArea(Poly8, Aec8, True, Psi.eMeshDensity.InteractionAreaVeryCoarse, False)
 
             Dim Poly9 As New CyMath.Geo2D.Poly2
             Poly9.AddPoint(Punkt(24))
@@ -195,21 +195,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly9.AddPoint(Punkt(27))
             Poly9.AddPoint(Punkt(26))
             Dim Aec9 As Aec.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            PsiView.CreateHeatArea(Poly9, Aec9, False, Psi.eMeshDensity.middle, False)
+            PsiView.CreateHeatArea(Poly9, Aec9, False, Psi.eMeshDensity.Mw1_Normal, False)
             Dim Poly10 As New CyMath.Geo2D.Poly2
             Poly10.AddPoint(Punkt(5))
             Poly10.AddPoint(Punkt(26))
             Poly10.AddPoint(Punkt(28))
             Poly10.AddPoint(Punkt(23))
             Dim Aec10 As Aec.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            PsiView.CreateHeatArea(Poly10, Aec10, False, Psi.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(Poly10, Aec10, False, Psi.eMeshDensity.Mw2_FeinNormal, False)
             Dim Poly11 As New CyMath.Geo2D.Poly2
             Poly11.AddPoint(Punkt(25))
             Poly11.AddPoint(Punkt(27))
             Poly11.AddPoint(Punkt(28))
             Poly11.AddPoint(Punkt(29))
             Dim Aec11 As Aec.Materials.IAECMaterial = Auswahl_Material(4).AecMaterial
-            PsiView.CreateHeatArea(Poly11, Aec11, False, Psi.eMeshDensity.tenuous, False)
+            PsiView.CreateHeatArea(Poly11, Aec11, False, Psi.eMeshDensity.Mw2_FeinNormal, False)
 
             ' The outside boundary is an open line. It runs along the outer wall face, around the
             ' inset corner, and down to the bottom of the outer zone.
@@ -220,26 +220,26 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly12.AddPoint(Punkt(21))
             Poly12.AddPoint(Punkt(12))
             Poly12.AddPoint(Punkt(17))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.outside, Poly12, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.Aussen, Poly12, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' The inside boundary is split into the wall face and the floor top. Each part gets
             ' its own set of RB_Innen values.
             Dim Poly13 As New CyMath.Geo2D.Poly2
             Poly13.AddPoint(Punkt(1))
             Poly13.AddPoint(Punkt(24))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.inside, Poly13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.Innen, Poly13, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim Poly14 As New CyMath.Geo2D.Poly2
             Poly14.AddPoint(Punkt(24))
             Poly14.AddPoint(Punkt(29))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.inside, Poly14, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.Innen, Poly14, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
             ' The unheated side has two parts, the bottom of layer 6 and the side of material 7.
             Dim Poly15 As New CyMath.Geo2D.Poly2
             Poly15.AddPoint(Punkt(19))
             Poly15.AddPoint(Punkt(20))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.free, Poly15, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.Unbeheizt, Poly15, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
             Dim Poly16 As New CyMath.Geo2D.Poly2
             Poly16.AddPoint(Punkt(19))
             Poly16.AddPoint(Punkt(18))
-            PsiView.CreateHeatBoundary(Psi.BoundaryType.free, Poly16, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
+            PsiView.CreateHeatBoundary(Psi.BoundaryType.Unbeheizt, Poly16, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
 
             PsiView.CreateUValueSection(Punkt(30), Punkt(31), "U1", Wirkungslaenge(1), 1)
             PsiView.CreateUValueSection(Punkt(32), Punkt(33), "U2", Wirkungslaenge(2), 0.6)
@@ -247,9 +247,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other item value leaves CalculationType as it was.
             Select Case Berechung_U_Wert
                 Case 0, 1
-                    PsiView.CalculationType = Psi.eCalculationType.psiValue
+                    PsiView.CalculationType = Psi.eCalculationType.U_1_Wert
                 Case 2
-                    PsiView.CalculationType = Psi.eCalculationType.fRSI
+                    PsiView.CalculationType = Psi.eCalculationType.U_2_Werte
             End Select
 
             ' Dimension chains are drawn only for the one-value types. Type 2 gets none.

@@ -134,7 +134,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(7))
             poly.AddPoint(Punkt(6))
             material = Auswahl_Material(2).AecMaterial
-            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.High, False)
 
             poly = New Poly2
             poly.AddPoint(Punkt(3))
@@ -160,7 +160,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(13))
             poly.AddPoint(Punkt(12))
             material = Auswahl_Material(5).AecMaterial
-            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.gross, False)
+            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.Low, False)
 
             poly = New Poly2
             poly.AddPoint(Punkt(10))
@@ -168,7 +168,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(20))
             poly.AddPoint(Punkt(23))
             material = Auswahl_Material(6).AecMaterial
-            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.High, False)
 
 
             poly = New Poly2
@@ -177,7 +177,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(35))
             poly.AddPoint(Punkt(34))
             material = Auswahl_Material(7).AecMaterial
-            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.gross, False)
+            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.Low, False)
 
             poly = New Poly2
             poly.AddPoint(Punkt(19))
@@ -187,7 +187,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(17))
             poly.AddPoint(Punkt(18))
             material = Auswahl_Material(8).AecMaterial
-            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.High, False)
 
             poly = New Poly2
             poly.AddPoint(Punkt(14))
@@ -199,7 +199,7 @@ Partial Public Class Form_Waermebruecke_bauen
             material = Auswahl_Material(0).AecMaterial
             ' Only the area of Auswahl_Material(0) is created with True as the third argument and
             ' with the ExtraStrong mesh.
-            psi.CreateHeatArea(poly, material, True, PsiTherm.eMeshDensity.veryTenuous, False)
+            psi.CreateHeatArea(poly, material, True, PsiTherm.eMeshDensity.ExtraStrong, False)
 
             poly = New Poly2
             poly.AddPoint(Punkt(24))
@@ -215,7 +215,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(28))
             poly.AddPoint(Punkt(23))
             material = Auswahl_Material(5).AecMaterial
-            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.gross, False)
+            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.Low, False)
 
             poly = New Poly2
             poly.AddPoint(Punkt(25))
@@ -223,7 +223,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(28))
             poly.AddPoint(Punkt(29))
             material = Auswahl_Material(4).AecMaterial
-            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.gross, False)
+            psi.CreateHeatArea(poly, material, False, PsiTherm.eMeshDensity.Low, False)
 
 
             'Randbedingung definieren
@@ -236,32 +236,32 @@ Partial Public Class Form_Waermebruecke_bauen
             poly.AddPoint(Punkt(21))
             poly.AddPoint(Punkt(12))
             poly.AddPoint(Punkt(17))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.outside, poly, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Surface, poly, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
 
             ' This adiabatic segment runs down the inner wall face from the top to the floor
             ' surface.
             poly = New Poly2
             poly.AddPoint(Punkt(1))
             poly.AddPoint(Punkt(24))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.adiabat, poly, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, poly, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
             ' This adiabatic segment runs along the floor top from the wall to x = h.
             poly = New Poly2
             poly.AddPoint(Punkt(24))
             poly.AddPoint(Punkt(29))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.adiabat, poly, Me.RB_Innen_3_Farbe, Me.RB_Innen_3_Text, Me.RB_Innen_3_Psi_Temp, Me.RB_Innen_3_Psi_Rs, Me.RB_Innen_3_f_Temp, Me.RB_Innen_3_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Adiabatic, poly, Me.RB_Innen_3_Farbe, Me.RB_Innen_3_Text, Me.RB_Innen_3_Psi_Temp, Me.RB_Innen_3_Psi_Rs, Me.RB_Innen_3_f_Temp, Me.RB_Innen_3_f_Rs)
 
             ' These two convection segments cover the underside of layer 7 and the vertical face
             ' of material 8 below it.
             poly = New Poly2
             poly.AddPoint(Punkt(34))
             poly.AddPoint(Punkt(35))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.free, poly, Me.RB_Unbeheizt_3_Farbe, Me.RB_Unbeheizt_3_Text, Me.RB_Unbeheizt_3_Psi_Temp, Me.RB_Unbeheizt_3_Psi_Rs, Me.RB_Unbeheizt_3_f_Temp, Me.RB_Unbeheizt_3_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Convection, poly, Me.RB_Unbeheizt_3_Farbe, Me.RB_Unbeheizt_3_Text, Me.RB_Unbeheizt_3_Psi_Temp, Me.RB_Unbeheizt_3_Psi_Rs, Me.RB_Unbeheizt_3_f_Temp, Me.RB_Unbeheizt_3_f_Rs)
 
             poly = New Poly2
             poly.AddPoint(Punkt(34))
             poly.AddPoint(Punkt(18))
-            psi.CreateHeatBoundary(PsiTherm.BoundaryType.free, poly, Me.RB_Unbeheizt_2_Farbe, Me.RB_Unbeheizt_2_Text, Me.RB_Unbeheizt_2_Psi_Temp, Me.RB_Unbeheizt_2_Psi_Rs, Me.RB_Unbeheizt_2_f_Temp, Me.RB_Unbeheizt_2_f_Rs)
+            psi.CreateHeatBoundary(PsiTherm.BoundaryType.Convection, poly, Me.RB_Unbeheizt_2_Farbe, Me.RB_Unbeheizt_2_Text, Me.RB_Unbeheizt_2_Psi_Temp, Me.RB_Unbeheizt_2_Psi_Rs, Me.RB_Unbeheizt_2_f_Temp, Me.RB_Unbeheizt_2_f_Rs)
 
             'U-Werte-Ermittlung
             psi.CreateUValueSection(Punkt(30), Punkt(31), "U1", Wirkungslaenge(1), 1)

@@ -55,7 +55,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Fenster.AddPoint(Punkt(7))
         Poly_Fenster.AddPoint(Punkt(6))
         Dim Mat_Poly_Poly_Fenster As IAECMaterial = Auswahl_Material(2).AecMaterial
-        PsiDetail.CreateHeatArea(Poly_Fenster, Mat_Poly_Poly_Fenster, , eMeshDensity.middle)
+        PsiDetail.CreateHeatArea(Poly_Fenster, Mat_Poly_Poly_Fenster, , eMeshDensity.foh)
 
         Dim Poly_Daemmung_17cm As New Poly2()
         Poly_Daemmung_17cm.AddPoint(Punkt(3))
@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Estrich.AddPoint(Punkt(21))
         ' Selector 7 also supplies the area from Punkt(34) to Punkt(19) further down.
         Dim Mat_Estrich As IAECMaterial = Auswahl_Material(7).AecMaterial
-        PsiDetail.CreateHeatArea(Poly_Estrich, Mat_Estrich, , eMeshDensity.middle)
+        PsiDetail.CreateHeatArea(Poly_Estrich, Mat_Estrich, , eMeshDensity.qoh)
 
         Dim Poly_Beton_Einschub_22cm As New Poly2()
         Poly_Beton_Einschub_22cm.AddPoint(Punkt(21))
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Beton_Einschub_22cm.AddPoint(Punkt(11))
         Poly_Beton_Einschub_22cm.AddPoint(Punkt(10))
         Dim Mat_Beton_Einschub_22cm As IAECMaterial = Auswahl_Material(5).AecMaterial
-        PsiDetail.CreateHeatArea(Poly_Beton_Einschub_22cm, Mat_Beton_Einschub_22cm, , eMeshDensity.middle)
+        PsiDetail.CreateHeatArea(Poly_Beton_Einschub_22cm, Mat_Beton_Einschub_22cm, , eMeshDensity.qoh)
 
         Dim Poly_Estrich_Breit As New Poly2()
         Poly_Estrich_Breit.AddPoint(Punkt(10))
@@ -98,7 +98,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Estrich_Breit.AddPoint(Punkt(20))
         Poly_Estrich_Breit.AddPoint(Punkt(23))
         Dim Mat_Estrich_Breit As IAECMaterial = Auswahl_Material(6).AecMaterial
-        PsiDetail.CreateHeatArea(Poly_Estrich_Breit, Mat_Estrich_Breit, , eMeshDensity.middle)
+        PsiDetail.CreateHeatArea(Poly_Estrich_Breit, Mat_Estrich_Breit, , eMeshDensity.foh)
 
         Dim Poly_Waermedaemmung_Verbund As New Poly2()
         Poly_Waermedaemmung_Verbund.AddPoint(Punkt(34))
@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Waermedaemmung_Verbund.AddPoint(Punkt(18))
         Poly_Waermedaemmung_Verbund.AddPoint(Punkt(19))
         Dim Mat_Waermedaemmung_Verbund As IAECMaterial = Auswahl_Material(7).AecMaterial
-        PsiDetail.CreateHeatArea(Poly_Waermedaemmung_Verbund, Mat_Waermedaemmung_Verbund, , eMeshDensity.middle)
+        PsiDetail.CreateHeatArea(Poly_Waermedaemmung_Verbund, Mat_Waermedaemmung_Verbund, , eMeshDensity.foh)
 
 
         Dim Poly_Estrich_Beschicht As New Poly2()
@@ -127,7 +127,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Mat_Daemmung_Kern As IAECMaterial = Auswahl_Material(0).AecMaterial
         ' This is the only area created with True and eMeshDensity.extreme, and the only one with
         ' six corners.
-        PsiDetail.CreateHeatArea(Poly_Daemmung_Kern, Mat_Daemmung_Kern, True, eMeshDensity.veryTenuous)
+        PsiDetail.CreateHeatArea(Poly_Daemmung_Kern, Mat_Daemmung_Kern, True, eMeshDensity.extreme)
         '*****************Materialbereiche****************************
 
         '*****************Randbedingungen****************************
@@ -147,7 +147,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Verlauf_Rand_2.AddPoint(Punkt(28))
         Verlauf_Rand_2.AddPoint(Punkt(23))
         Dim Mat_Verlauf_Rand_2 As IAECMaterial = Auswahl_Material(5).AecMaterial
-        PsiDetail.CreateHeatArea(Verlauf_Rand_2, Mat_Verlauf_Rand_2, , eMeshDensity.middle)
+        PsiDetail.CreateHeatArea(Verlauf_Rand_2, Mat_Verlauf_Rand_2, , eMeshDensity.qoh)
 
         Dim Verlauf_Rand_3 As New Poly2()
         Verlauf_Rand_3.AddPoint(Punkt(25))
@@ -155,7 +155,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Verlauf_Rand_3.AddPoint(Punkt(28))
         Verlauf_Rand_3.AddPoint(Punkt(29))
         Dim Mat_Verlauf_Rand_3 As IAECMaterial = Auswahl_Material(4).AecMaterial
-        PsiDetail.CreateHeatArea(Verlauf_Rand_3, Mat_Verlauf_Rand_3, , eMeshDensity.middle)
+        PsiDetail.CreateHeatArea(Verlauf_Rand_3, Mat_Verlauf_Rand_3, , eMeshDensity.qoh)
 
         '*****************Randbedingungen****************************
 
@@ -170,7 +170,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Aussen_1.AddPoint(Punkt(13))
         Aussen_1.AddPoint(Punkt(17))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.outside, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.Exterior, Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         Dim Innen_2_1 As New Poly2()
         ' The interior boundary is passed as four separate two-point pieces with the same colour,
@@ -178,25 +178,25 @@ Partial Public Class Form_Waermebruecke_bauen
         Innen_2_1.AddPoint(Punkt(1))
         Innen_2_1.AddPoint(Punkt(24))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Innen_2_2 As New Poly2()
         Innen_2_2.AddPoint(Punkt(24))
         Innen_2_2.AddPoint(Punkt(29))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Innen_2_3 As New Poly2()
         Innen_2_3.AddPoint(Punkt(20))
         Innen_2_3.AddPoint(Punkt(35))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Innen_2_4 As New Poly2()
         Innen_2_4.AddPoint(Punkt(35))
         Innen_2_4.AddPoint(Punkt(36))
 
-        PsiDetail.CreateHeatBoundary(BoundaryType.inside, Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiDetail.CreateHeatBoundary(BoundaryType.Interior, Innen_2_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         '********************Raumluefte****************************
 
         '**********************U-Wert-Pfeile*********************************************
@@ -214,8 +214,8 @@ Partial Public Class Form_Waermebruecke_bauen
         Select Case Psi_BHZ
             ' Only item data 0, 1 and 2 are mapped. Any other value leaves the calculation type
             ' the new detail already has.
-            Case 0, 1 : PsiDetail.CalculationType = eCalculationType.psiValue
-            Case 2 : PsiDetail.CalculationType = eCalculationType.fRSI
+            Case 0, 1 : PsiDetail.CalculationType = eCalculationType.R
+            Case 2 : PsiDetail.CalculationType = eCalculationType.T
         End Select
         '*************Vorbereitung Psi Berechnung Berechnungsart**************
         '*****************Ausgabe der AAW**********************

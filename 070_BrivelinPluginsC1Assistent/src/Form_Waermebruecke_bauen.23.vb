@@ -34,7 +34,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_1.AddPoint(Punkt(6))
         poly2_1.AddPoint(Punkt(5))
         PsiDetailElement.CreateHeatArea(poly2_1, Auswahl_Material(4).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.middle, False)
+                                        PlugIns.PsiTherm.eMeshDensity.Standard, False)
 
         'Fläche 3: Wärmedämmverbundsystem
         Dim poly2_2 As New Geo2D.Poly2
@@ -45,7 +45,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_2.AddPoint(Punkt(8))
         poly2_2.AddPoint(Punkt(6))
         PsiDetailElement.CreateHeatArea(poly2_2, Auswahl_Material(5).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                                        PlugIns.PsiTherm.eMeshDensity.FineInsulate, False)
 
         'Fläche 12: Sturzstein
         Dim poly2_4 As New Geo2D.Poly2
@@ -54,7 +54,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_4.AddPoint(Punkt(16))
         poly2_4.AddPoint(Punkt(15))
         PsiDetailElement.CreateHeatArea(poly2_4, Auswahl_Material(6).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.middle, False)
+                                        PlugIns.PsiTherm.eMeshDensity.Standard, False)
 
         'Fläche 18: Fensterstock
         Dim poly2_6 As New Geo2D.Poly2
@@ -63,7 +63,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_6.AddPoint(Punkt(18))
         poly2_6.AddPoint(Punkt(17))
         PsiDetailElement.CreateHeatArea(poly2_6, Auswahl_Material(7).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.tenuous, True)
+                                        PlugIns.PsiTherm.eMeshDensity.Fine, True)
 
         'Fläche 4: Innenputz
         Dim poly2_9 As New Geo2D.Poly2
@@ -74,7 +74,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_9.AddPoint(Punkt(11))
         poly2_9.AddPoint(Punkt(9))
         PsiDetailElement.CreateHeatArea(poly2_9, Auswahl_Material(6).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                                        PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
         'Fläche 5: Putz
         Dim poly2_7 As New Geo2D.Poly2
@@ -83,7 +83,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_7.AddPoint(Punkt(22))
         poly2_7.AddPoint(Punkt(23))
         PsiDetailElement.CreateHeatArea(poly2_7, Auswahl_Material(3).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                                        PlugIns.PsiTherm.eMeshDensity.FineInsulate, False)
 
         'Fläche 13: Dämmung unten
         Dim poly2_5 As New Geo2D.Poly2
@@ -92,7 +92,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_5.AddPoint(Punkt(27))
         poly2_5.AddPoint(Punkt(26))
         PsiDetailElement.CreateHeatArea(poly2_5, Auswahl_Material(2).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.middle, False)
+                                        PlugIns.PsiTherm.eMeshDensity.Standard, False)
 
         'Fläche 14: Dämmung rechts
         Dim poly2_8 As New Geo2D.Poly2
@@ -101,7 +101,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_8.AddPoint(Punkt(28))
         poly2_8.AddPoint(Punkt(26))
         PsiDetailElement.CreateHeatArea(poly2_8, Auswahl_Material(2).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                                        PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
         'Fläche 15: Dämmung oben
         Dim poly2_10 As New Geo2D.Poly2
@@ -110,7 +110,7 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_10.AddPoint(Punkt(28))
         poly2_10.AddPoint(Punkt(29))
         PsiDetailElement.CreateHeatArea(poly2_10, Auswahl_Material(1).AecMaterial, False,
-                                        PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                                        PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
         'Fläche 8: Außenluft
         Dim poly2_14 As New Geo2D.Poly2
@@ -121,7 +121,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The outside air area is the only one that passes True in the third argument, and it uses
         ' the finest mesh.
         PsiDetailElement.CreateHeatArea(poly2_14, Auswahl_Material(0).AecMaterial, True,
-                                        PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+                                        PlugIns.PsiTherm.eMeshDensity.ExtremeFine, False)
 
         'Randbedingungen
         Dim poly2_13 As New Geo2D.Poly2
@@ -129,34 +129,34 @@ Partial Public Class Form_Waermebruecke_bauen
         poly2_13.AddPoint(Punkt(13))
         poly2_13.AddPoint(Punkt(11))
         poly2_13.AddPoint(Punkt(8))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, poly2_13,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outdoor, poly2_13,
                                        RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs,
                                        RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
         Dim poly2_11 As New Geo2D.Poly2
         poly2_11.AddPoint(Punkt(18))
         poly2_11.AddPoint(Punkt(24))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, poly2_11,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, poly2_11,
                                         RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs,
                                         RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim poly2_12 As New Geo2D.Poly2
         poly2_12.AddPoint(Punkt(24))
         poly2_12.AddPoint(Punkt(29))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, poly2_12,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Indoor, poly2_12,
                                         RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs,
                                         RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
         Dim poly2_15 As New Geo2D.Poly2
         poly2_15.AddPoint(Punkt(1))
         poly2_15.AddPoint(Punkt(22))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.free, poly2_15,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Unheated, poly2_15,
                                         RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp,
                                         RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
 
         Dim poly2_16 As New Geo2D.Poly2
         poly2_16.AddPoint(Punkt(1))
         poly2_16.AddPoint(Punkt(5))
-        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.free, poly2_16,
+        PsiDetailElement.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Unheated, poly2_16,
                                         RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp,
                                         RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
 
@@ -167,9 +167,9 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Any other value leaves CalculationType at the value the new view starts with.
         Select Case Berechnungsart
             Case 0, 1
-                PsiDetailElement.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                PsiDetailElement.CalculationType = PlugIns.PsiTherm.eCalculationType.Psi
             Case 2
-                PsiDetailElement.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                PsiDetailElement.CalculationType = PlugIns.PsiTherm.eCalculationType.PsiUValue
         End Select
 
         ' The offsets have opposite signs, so the two chains end up on opposite sides of their

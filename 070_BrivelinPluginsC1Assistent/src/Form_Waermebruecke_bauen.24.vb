@@ -58,7 +58,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(8))
             Polygon.AddPoint(Punkt(6))
             Material = Auswahl_Material(5).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.gross, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Coarse, False)
 
             Polygon = New Poly2
 
@@ -67,7 +67,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(16))
             Polygon.AddPoint(Punkt(15))
             Material = Auswahl_Material(6).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.tenuous, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Fine, False)
 
             Polygon = New Poly2
 
@@ -76,7 +76,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(18))
             Polygon.AddPoint(Punkt(17))
             Material = Auswahl_Material(7).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.middle, True)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Normal, True)
 
             Polygon = New Poly2
 
@@ -87,7 +87,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(11))
             Polygon.AddPoint(Punkt(9))
             Material = Auswahl_Material(6).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.middle, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Normal, False)
 
             Polygon = New Poly2
 
@@ -96,7 +96,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(22))
             Polygon.AddPoint(Punkt(23))
             Material = Auswahl_Material(3).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.gross, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Coarse, False)
 
             Polygon = New Poly2
 
@@ -105,7 +105,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(22))
             Polygon.AddPoint(Punkt(5))
             Material = Auswahl_Material(4).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.tenuous, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Fine, False)
 
             Polygon = New Poly2
 
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(27))
             Polygon.AddPoint(Punkt(26))
             Material = Auswahl_Material(2).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.tenuous, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Fine, False)
 
             Polygon = New Poly2
 
@@ -123,7 +123,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(28))
             Polygon.AddPoint(Punkt(26))
             Material = Auswahl_Material(2).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.middle, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Normal, False)
 
             Polygon = New Poly2
 
@@ -132,7 +132,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(28))
             Polygon.AddPoint(Punkt(29))
             Material = Auswahl_Material(1).AecMaterial
-            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.middle, False)
+            NewView.CreateHeatArea(Polygon, Material, False, eMeshDensity.Normal, False)
 
             Polygon = New Poly2
 
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(0).AecMaterial
             ' Only this area passes True as the third argument, and it is the only one meshed
             ' VeryFine.
-            NewView.CreateHeatArea(Polygon, Material, True, eMeshDensity.veryTenuous, False)
+            NewView.CreateHeatArea(Polygon, Material, True, eMeshDensity.VeryFine, False)
 
             '-------------------------------------------------------------
             ' Wärmedurchgangszahlrandbedingungen hinzufügen
@@ -158,21 +158,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon.AddPoint(Punkt(13))
             Polygon.AddPoint(Punkt(11))
             Polygon.AddPoint(Punkt(8))
-            NewView.CreateHeatBoundary(BoundaryType.outside, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            NewView.CreateHeatBoundary(BoundaryType.Rs_K, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
                                        RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Polygon = New Poly2
 
             Polygon.AddPoint(Punkt(18))
             Polygon.AddPoint(Punkt(24))
-            NewView.CreateHeatBoundary(BoundaryType.inside, Polygon, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            NewView.CreateHeatBoundary(BoundaryType.Line, Polygon, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                                        RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Polygon = New Poly2
 
             Polygon.AddPoint(Punkt(24))
             Polygon.AddPoint(Punkt(29))
-            NewView.CreateHeatBoundary(BoundaryType.inside, Polygon, RB_Innen_3_Farbe, RB_Innen_3_Text, _
+            NewView.CreateHeatBoundary(BoundaryType.Line, Polygon, RB_Innen_3_Farbe, RB_Innen_3_Text, _
                                        RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Polygon = New Poly2
@@ -209,11 +209,11 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other value leaves the view's calculation type as CreatePsiThermView set it.
             Select Case aktive_Berechnungsart
                 Case 0, 1
-                    NewView.CalculationType = eCalculationType.psiValue
+                    NewView.CalculationType = eCalculationType.Ra
 
                 Case 2
                     ' Both flags are combined with Or, so this mode requests both results at once.
-                    NewView.CalculationType = eCalculationType.fRSI Or eCalculationType.fRSI
+                    NewView.CalculationType = eCalculationType.Ra Or eCalculationType.U
             End Select
 
             '-------------------------------------------------------------

@@ -136,7 +136,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_Quelle.AddPoint(Punkt(11))
             Polygon_Geometry_Quelle.AddPoint(Punkt(5))
             Dim QuellMat As IAECMaterial = Me.Auswahl_Material(1).AecMaterial()
-            Dim MeshDensity As eMeshDensity = PsiTherm.eMeshDensity.gross
+            Dim MeshDensity As eMeshDensity = PsiTherm.eMeshDensity.e0_Mesh_1_Element_Thickness
             PSI_detail.CreateHeatArea(Polygon_Geometry_Quelle, QuellMat, False, MeshDensity, False)
 
             ' innnere Außenhaut Nord-West
@@ -149,7 +149,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim QuellMat21 As IAECMaterial = Me.Auswahl_Material(2).AecMaterial()
             ' Material 2 gets 5 elements per thickness, material 3 and the concrete 3, and every
             ' other area 1.
-            Dim MeshDensity21 As eMeshDensity = PsiTherm.eMeshDensity.veryTenuous
+            Dim MeshDensity21 As eMeshDensity = PsiTherm.eMeshDensity.e2_Mesh_5_Elements_Per_Thickness
             PSI_detail.CreateHeatArea(Polygon_Geometry_Quelle21, QuellMat21, False, MeshDensity21, False)
 
             ' Außenhaut innen Nord-Ost
@@ -160,7 +160,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_Quelle22.AddPoint(Punkt(24))
             Polygon_Geometry_Quelle22.AddPoint(Punkt(23))
             Dim QuellMat22 As IAECMaterial = Me.Auswahl_Material(3).AecMaterial()
-            Dim MeshDensity22 As eMeshDensity = PsiTherm.eMeshDensity.tenuous
+            Dim MeshDensity22 As eMeshDensity = PsiTherm.eMeshDensity.e1_Mesh_3_Elements_Per_Thickness
             PSI_detail.CreateHeatArea(Polygon_Geometry_Quelle22, QuellMat22, False, MeshDensity22, False)
 
             ' Außenhaut Nord-Ost (innenliegend)
@@ -171,7 +171,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_Quelle4.AddPoint(Punkt(8))
             Polygon_Geometry_Quelle4.AddPoint(Punkt(7))
             Dim QuellMat4 As IAECMaterial = Me.Auswahl_Material(4).AecMaterial()
-            Dim MeshDensity4 As eMeshDensity = PsiTherm.eMeshDensity.gross
+            Dim MeshDensity4 As eMeshDensity = PsiTherm.eMeshDensity.e0_Mesh_1_Element_Thickness
             PSI_detail.CreateHeatArea(Polygon_Geometry_Quelle4, QuellMat4, False, MeshDensity4, False)
 
             ' Ebene Fürsprung
@@ -184,7 +184,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' polygon and 5 the concrete area. Detail_42_Setzen puts the same insulation material
             ' into 3 and 7.
             Dim QuellMat77 As IAECMaterial = Me.Auswahl_Material(7).AecMaterial()
-            Dim MeshDensity77 As eMeshDensity = PsiTherm.eMeshDensity.gross
+            Dim MeshDensity77 As eMeshDensity = PsiTherm.eMeshDensity.e0_Mesh_1_Element_Thickness
             PSI_detail.CreateHeatArea(Polygon_Geometry_Quelle77, QuellMat77, False, MeshDensity77, False)
 
             ' Fensterpolygon
@@ -194,7 +194,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_Quelle76.AddPoint(Punkt(13))
             Polygon_Geometry_Quelle76.AddPoint(Punkt(14))
             Dim QuellMat76 As IAECMaterial = Me.Auswahl_Material(6).AecMaterial()
-            Dim MeshDensity76 As eMeshDensity = PsiTherm.eMeshDensity.gross
+            Dim MeshDensity76 As eMeshDensity = PsiTherm.eMeshDensity.e0_Mesh_1_Element_Thickness
             PSI_detail.CreateHeatArea(Polygon_Geometry_Quelle76, QuellMat76, False, MeshDensity76, False)
 
             ' Stahlbeton-Poly
@@ -204,7 +204,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_Quelle16.AddPoint(Punkt(18))
             Polygon_Geometry_Quelle16.AddPoint(Punkt(17))
             Dim QuellMat16 As IAECMaterial = Me.Auswahl_Material(5).AecMaterial()
-            Dim MeshDensity16 As eMeshDensity = PsiTherm.eMeshDensity.tenuous
+            Dim MeshDensity16 As eMeshDensity = PsiTherm.eMeshDensity.e1_Mesh_3_Elements_Per_Thickness
             ' Only the concrete area passes True as the last argument.
             PSI_detail.CreateHeatArea(Polygon_Geometry_Quelle16, QuellMat16, False, MeshDensity16, True)
 
@@ -220,7 +220,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_RB_11.AddPoint(Punkt(10))
             Polygon_Geometry_RB_11.AddPoint(Punkt(8))
             Polygon_Geometry_RB_11.AddPoint(Punkt(4))
-            Dim Waermeuebergang As BoundaryType = PsiTherm.BoundaryType.earth
+            Dim Waermeuebergang As BoundaryType = PsiTherm.BoundaryType.e6_Outer_Ground_Surface
             PSI_detail.CreateHeatBoundary(Waermeuebergang, Polygon_Geometry_RB_11, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Polygon_Geometry_RB_21 As New Geo2D.Poly2
@@ -230,7 +230,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_Geometry_RB_21.AddPoint(Punkt(14))
             Polygon_Geometry_RB_21.AddPoint(Punkt(5))
             Polygon_Geometry_RB_21.AddPoint(Punkt(1))
-            Dim Waermeuebergang21 As BoundaryType = PsiTherm.BoundaryType.inside
+            Dim Waermeuebergang21 As BoundaryType = PsiTherm.BoundaryType.e0_Interior_Surface_Of_Outer_Walls
             PSI_detail.CreateHeatBoundary(Waermeuebergang21, Polygon_Geometry_RB_21, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
@@ -261,8 +261,8 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Only ItemData 0, 1 and 2 are mapped, and any other value leaves CalculationType
             ' untouched.
             Select Case Berechnungsart
-                Case 0, 1 : PSI_detail.CalculationType = PsiTherm.eCalculationType.psiValue
-                Case Is = 2 : PSI_detail.CalculationType = PsiTherm.eCalculationType.fRSI
+                Case 0, 1 : PSI_detail.CalculationType = PsiTherm.eCalculationType.e1_ContinueDetailedCalculation
+                Case Is = 2 : PSI_detail.CalculationType = PsiTherm.eCalculationType.e3_UValueCalculation
             End Select
 
 

@@ -30,14 +30,14 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(11))
             dieFlaeche.AddPoint(Punkt(5))
             dasMaterial = Auswahl_Material(1).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(2))
             dieFlaeche.AddPoint(Punkt(23))
             dieFlaeche.AddPoint(Punkt(24))
             dieFlaeche.AddPoint(Punkt(6))
             dasMaterial = Auswahl_Material(2).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.middle, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity2, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(3))
             dieFlaeche.AddPoint(Punkt(7))
@@ -46,42 +46,42 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(24))
             dieFlaeche.AddPoint(Punkt(23))
             dasMaterial = Auswahl_Material(3).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.tenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity1, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(3))
             dieFlaeche.AddPoint(Punkt(4))
             dieFlaeche.AddPoint(Punkt(8))
             dieFlaeche.AddPoint(Punkt(7))
             dasMaterial = Auswahl_Material(4).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(25))
             dieFlaeche.AddPoint(Punkt(26))
             dieFlaeche.AddPoint(Punkt(27))
             dieFlaeche.AddPoint(Punkt(28))
             dasMaterial = Auswahl_Material(4).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(9))
             dieFlaeche.AddPoint(Punkt(10))
             dieFlaeche.AddPoint(Punkt(16))
             dieFlaeche.AddPoint(Punkt(15))
             dasMaterial = Auswahl_Material(7).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(11))
             dieFlaeche.AddPoint(Punkt(12))
             dieFlaeche.AddPoint(Punkt(13))
             dieFlaeche.AddPoint(Punkt(14))
             dasMaterial = Auswahl_Material(6).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(15))
             dieFlaeche.AddPoint(Punkt(16))
             dieFlaeche.AddPoint(Punkt(18))
             dieFlaeche.AddPoint(Punkt(17))
             dasMaterial = Auswahl_Material(5).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.tenuous, True)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity1, True)
             ' Randbedingungen
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(18))
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(27))
             dieFlaeche.AddPoint(Punkt(8))
             dieFlaeche.AddPoint(Punkt(4))
-            psiView.CreateHeatBoundary(BoundaryType.outside, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
+            psiView.CreateHeatBoundary(BoundaryType.Type_6, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                      RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(17))
@@ -99,16 +99,16 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(14))
             dieFlaeche.AddPoint(Punkt(5))
             dieFlaeche.AddPoint(Punkt(1))
-            psiView.CreateHeatBoundary(BoundaryType.inside, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
+            psiView.CreateHeatBoundary(BoundaryType.Type_1, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
                     RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             psiView.CreateUValueSection(Punkt(21), Punkt(22), "U1", Wirkungslaenge(1), 1)
             psiView.CreateUValueSection(Punkt(19), Punkt(20), "U2", Wirkungslaenge(2), 1)
             ' Values other than 0, 1 and 2 leave CalculationType unchanged.
             Select Case Berechnungsart
                 Case 0, 1
-                    psiView.CalculationType = eCalculationType.psiValue
+                    psiView.CalculationType = eCalculationType.eTemperature
                 Case 2
-                    psiView.CalculationType = eCalculationType.fRSI
+                    psiView.CalculationType = eCalculationType.eGanzesDetailBewerten
             End Select
             Masskette_einfuegen(psiView, Punkt(30), Punkt(31), -0.2, "AW")
             Masskette_einfuegen(psiView, Punkt(32), Punkt(33), -0.2, "AAW")
@@ -271,21 +271,21 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(3))
             dieFlaeche.AddPoint(Punkt(4))
             dasMaterial = Auswahl_Material(5).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(5))
             dieFlaeche.AddPoint(Punkt(6))
             dieFlaeche.AddPoint(Punkt(7))
             dieFlaeche.AddPoint(Punkt(8))
             dasMaterial = Auswahl_Material(4).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.tenuous, True)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity1, True)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(13))
             dieFlaeche.AddPoint(Punkt(14))
             dieFlaeche.AddPoint(Punkt(16))
             dieFlaeche.AddPoint(Punkt(15))
             dasMaterial = Auswahl_Material(7).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.middle, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity2, False)
             dieFlaeche = New Poly2
             ' This area runs from y = -0.11 down to -0.02 - Hoehe. Hoehe is never below 1.0,
             ' so the bottom edge always lies below the top edge.
@@ -294,28 +294,28 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(17))
             dieFlaeche.AddPoint(Punkt(28))
             dasMaterial = Auswahl_Material(2).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.middle, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity2, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(9))
             dieFlaeche.AddPoint(Punkt(10))
             dieFlaeche.AddPoint(Punkt(11))
             dieFlaeche.AddPoint(Punkt(12))
             dasMaterial = Auswahl_Material(6).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(22))
             dieFlaeche.AddPoint(Punkt(21))
             dieFlaeche.AddPoint(Punkt(19))
             dieFlaeche.AddPoint(Punkt(20))
             dasMaterial = Auswahl_Material(3).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             dieFlaeche = New Poly2
             dieFlaeche.AddPoint(Punkt(23))
             dieFlaeche.AddPoint(Punkt(24))
             dieFlaeche.AddPoint(Punkt(26))
             dieFlaeche.AddPoint(Punkt(25))
             dasMaterial = Auswahl_Material(1).AecMaterial
-            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.veryTenuous, False)
+            psiView.CreateHeatArea(dieFlaeche, dasMaterial, False, eMeshDensity.eMeshDensity0, False)
             ' Randbedingungen --------------------------------------------------------------------------------------------
             dieFlaeche = New Poly2
             ' Both boundaries are open polylines along the faces. The exterior one runs from
@@ -326,7 +326,7 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(20))
             dieFlaeche.AddPoint(Punkt(22))
             dieFlaeche.AddPoint(Punkt(21))
-            psiView.CreateHeatBoundary(BoundaryType.outside, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
+            psiView.CreateHeatBoundary(BoundaryType.Type_6, dieFlaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
                                RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' --------------------------------------------------------------------------------------------
             dieFlaeche = New Poly2
@@ -336,16 +336,16 @@ Partial Public Class Form_Waermebruecke_bauen
             dieFlaeche.AddPoint(Punkt(3))
             dieFlaeche.AddPoint(Punkt(26))
             dieFlaeche.AddPoint(Punkt(24))
-            psiView.CreateHeatBoundary(BoundaryType.inside, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
+            psiView.CreateHeatBoundary(BoundaryType.Type_1, dieFlaeche, RB_Innen_2_Farbe, RB_Innen_2_Text,
                                RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             psiView.CreateUValueSection(Punkt(96), Punkt(97), "U1", Wirkungslaenge(1), 1)
             psiView.CreateUValueSection(Punkt(98), Punkt(99), "U2", Wirkungslaenge(2), 1)
             ' Any other value leaves CalculationType as the new view set it.
             Select Case Berechnungsart
                 Case 0, 1
-                    psiView.CalculationType = eCalculationType.psiValue
+                    psiView.CalculationType = eCalculationType.eTemperature
                 Case 2
-                    psiView.CalculationType = eCalculationType.fRSI
+                    psiView.CalculationType = eCalculationType.eGanzesDetailBewerten
             End Select
             ' Both chains run along x = -0.07: AW from 0 up to Hoehe, AAW from -Hoehe up to 0.
             Masskette_einfuegen(psiView, Punkt(93), Punkt(92), -0.2, "AW")

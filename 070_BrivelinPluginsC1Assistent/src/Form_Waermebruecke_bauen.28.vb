@@ -162,7 +162,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Materials are bound by selector index, so reordering the selectors changes which
             ' layer gets which material.
             Dim CM As IAECMaterial = Me.Auswahl_Material(6).AecMaterial
-            R.CreateHeatArea(RP, CM, False, eMeshDensity.middle, False)
+            R.CreateHeatArea(RP, CM, False, eMeshDensity.Normal, False)
 
 
             'Rechteck 2 (Bereich oben links, Aussenwand) erstellen.
@@ -172,7 +172,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RP2.AddPoint(Punkt(7))
             RP2.AddPoint(Punkt(8))
             Dim CM2 As IAECMaterial = Me.Auswahl_Material(5).AecMaterial
-            R.CreateHeatArea(RP2, CM2, False, eMeshDensity.tenuous, True)
+            R.CreateHeatArea(RP2, CM2, False, eMeshDensity.Fine, True)
 
             'Rechteck 3 (Innenputz) erstellen.
             Dim RP5 As New Poly2
@@ -181,7 +181,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RP5.AddPoint(Punkt(19))
             RP5.AddPoint(Punkt(20))
             Dim CM5 As IAECMaterial = Me.Auswahl_Material(8).AecMaterial
-            R.CreateHeatArea(RP5, CM5, False, eMeshDensity.tenuous, False)
+            R.CreateHeatArea(RP5, CM5, False, eMeshDensity.Fine2, False)
 
             'Rechteck 4 (Dämmung) erstellen.
             Dim RP1 As New Poly2
@@ -190,7 +190,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RP1.AddPoint(Punkt(23))
             RP1.AddPoint(Punkt(24))
             Dim CM1 As IAECMaterial = Me.Auswahl_Material(2).AecMaterial
-            R.CreateHeatArea(RP1, CM1, False, eMeshDensity.tenuous, False)
+            R.CreateHeatArea(RP1, CM1, False, eMeshDensity.Fine2, False)
 
             'Rechteck 5 (Putz) erstellen.
             Dim RP3 As New Poly2
@@ -199,7 +199,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RP3.AddPoint(Punkt(15))
             RP3.AddPoint(Punkt(16))
             Dim CM3 As IAECMaterial = Me.Auswahl_Material(7).AecMaterial
-            R.CreateHeatArea(RP3, CM3, False, eMeshDensity.middle, False)
+            R.CreateHeatArea(RP3, CM3, False, eMeshDensity.Normal, False)
 
             'Rechteck 6 (Fenster) erstellen.
             Dim RP9 As New Poly2
@@ -208,7 +208,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RP9.AddPoint(Punkt(29))
             RP9.AddPoint(Punkt(32))
             Dim CM9 As IAECMaterial = Me.Auswahl_Material(4).AecMaterial
-            R.CreateHeatArea(RP9, CM9, False, eMeshDensity.tenuous, False)
+            R.CreateHeatArea(RP9, CM9, False, eMeshDensity.Fine, False)
 
             'Rechteck 7 (Fensterbank) erstellen.
             Dim RP8 As New Poly2
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RP8.AddPoint(Punkt(28))
             RP8.AddPoint(Punkt(25))
             Dim CM8 As IAECMaterial = Me.Auswahl_Material(1).AecMaterial
-            R.CreateHeatArea(RP8, CM8, False, eMeshDensity.middle, False)
+            R.CreateHeatArea(RP8, CM8, False, eMeshDensity.Normal, False)
 
             'Rechteck 8 (Tragwerk) erstellen.
             Dim RP10 As New Poly2
@@ -226,7 +226,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RP10.AddPoint(Punkt(11))
             RP10.AddPoint(Punkt(12))
             Dim CM10 As IAECMaterial = Me.Auswahl_Material(3).AecMaterial
-            R.CreateHeatArea(RP10, CM10, False, eMeshDensity.middle, False)
+            R.CreateHeatArea(RP10, CM10, False, eMeshDensity.Normal, False)
 
 
             '******************************************************************************************************************************************
@@ -243,7 +243,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly1.AddPoint(Punkt(32))
             ' The temperature boundary follows the left outline from the top of the wall down the
             ' outer faces of the window.
-            R.CreateHeatBoundary(BoundaryType.outside, poly1, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
+            R.CreateHeatBoundary(BoundaryType.Temperature, poly1, Me.RB_Aussen_1_Farbe, Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs, Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
 
             'Randbedingung 2 erzeugen (unbeheizt)
             Dim poly2 As New Poly2
@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly2.AddPoint(Punkt(28))
             ' The adiabatic outline traces the remaining outer faces, from point 6 across the top
             ' and down the right side to the bottom at point 28.
-            R.CreateHeatBoundary(BoundaryType.adiabat, poly2, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
+            R.CreateHeatBoundary(BoundaryType.Adiabatic, poly2, Me.RB_Innen_2_Farbe, Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs, Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
 
             '******************************************************************************************************************************************
@@ -273,9 +273,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnungsart setzen
             Select Case Auswahlindex
                 Case 0, 1
-                    R.CalculationType = eCalculationType.psiValue
+                    R.CalculationType = eCalculationType.LinearThermalTransmission
                 Case 2
-                    R.CalculationType = eCalculationType.fRSI
+                    R.CalculationType = eCalculationType.IrregularThermalTransmission
 
             End Select
 

@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
       ' Heat areas read selectors 1, 2 and 4 to 9, so Auswahl_Material must hold a selector at
       ' each of these indices before this runs.
       PolyMaterial = Auswahl_Material(7).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.gross)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.coarse)
       Polygon = New CyMath.Geo2D.Poly2
       Polygon.AddPoint(Punkt(5))
       Polygon.AddPoint(Punkt(6))
@@ -120,49 +120,49 @@ Partial Public Class Form_Waermebruecke_bauen
       Polygon.AddPoint(Punkt(15))
       Polygon.AddPoint(Punkt(16))
       PolyMaterial = Auswahl_Material(9).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.tenuous)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.fine)
       Polygon = New CyMath.Geo2D.Poly2
       Polygon.AddPoint(Punkt(17))
       Polygon.AddPoint(Punkt(18))
       Polygon.AddPoint(Punkt(19))
       Polygon.AddPoint(Punkt(20))
       PolyMaterial = Auswahl_Material(4).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.tenuous)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.fine)
       Polygon = New CyMath.Geo2D.Poly2
       Polygon.AddPoint(Punkt(33))
       Polygon.AddPoint(Punkt(34))
       Polygon.AddPoint(Punkt(35))
       Polygon.AddPoint(Punkt(36))
       PolyMaterial = Auswahl_Material(8).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.gross)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.coarse)
       Polygon = New CyMath.Geo2D.Poly2
       Polygon.AddPoint(Punkt(25))
       Polygon.AddPoint(Punkt(26))
       Polygon.AddPoint(Punkt(27))
       Polygon.AddPoint(Punkt(28))
       PolyMaterial = Auswahl_Material(2).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.tenuous)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.fine)
       Polygon = New CyMath.Geo2D.Poly2
       Polygon.AddPoint(Punkt(29))
       Polygon.AddPoint(Punkt(30))
       Polygon.AddPoint(Punkt(31))
       Polygon.AddPoint(Punkt(32))
       PolyMaterial = Auswahl_Material(1).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.gross)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.coarse)
       Polygon = New CyMath.Geo2D.Poly2
       Polygon.AddPoint(Punkt(9))
       Polygon.AddPoint(Punkt(10))
       Polygon.AddPoint(Punkt(11))
       Polygon.AddPoint(Punkt(12))
       PolyMaterial = Auswahl_Material(5).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.gross)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.coarse)
       Polygon = New CyMath.Geo2D.Poly2
       Polygon.AddPoint(Punkt(21))
       Polygon.AddPoint(Punkt(22))
       Polygon.AddPoint(Punkt(23))
       Polygon.AddPoint(Punkt(24))
       PolyMaterial = Auswahl_Material(5).AecMaterial
-      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.gross)
+      PsiThermObject.CreateHeatArea(Polygon, PolyMaterial, False, PlugIns.PsiTherm.eMeshDensity.coarse)
       'Randbedingung aussen
       Polygon = New CyMath.Geo2D.Poly2
       ' The point order traces the exterior edge down the pillar face to Punkt(10), across the top
@@ -171,7 +171,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Polygon.AddPoint(Punkt(10))
       Polygon.AddPoint(Punkt(9))
       Polygon.AddPoint(Punkt(12))
-      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.adiabat, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Heat_Insulation, Polygon, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
       'Randbedingung innen
       Dim Polygon5 As New CyMath.Geo2D.Poly2
       ' The interior edge runs down the inner pillar face, along and under the slab to Punkt(3),
@@ -182,7 +182,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Polygon5.AddPoint(Punkt(3))
       Polygon5.AddPoint(Punkt(30))
       Polygon5.AddPoint(Punkt(31))
-      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, Polygon5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+      PsiThermObject.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Temperature, Polygon5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
       Dim P1 As CyMath.Vector2 = Punkt(96)
       Dim P2 As CyMath.Vector2 = Punkt(97)
       ' Both sections get Pfeilerabstand as their length, taken from Wirkungslaenge.
@@ -193,9 +193,9 @@ Partial Public Class Form_Waermebruecke_bauen
       ' Values other than 0, 1 and 2 leave CalculationType as the new view set it.
       Select Case Berechnungsart
         Case 0, 1 'Lambda-Linie
-          PsiThermObject.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+          PsiThermObject.CalculationType = PlugIns.PsiTherm.eCalculationType.LambdaLine
         Case 2 'U+Lambda-Linie
-          PsiThermObject.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+          PsiThermObject.CalculationType = PlugIns.PsiTherm.eCalculationType.ULambdaLine
       End Select
       ' Both chains run along x = -Dicke_Pfeiler - 0.2, left of the outer face: one from 0 up to
       ' Pfeilerabstand, one from -Pfeilerabstand up to 0.

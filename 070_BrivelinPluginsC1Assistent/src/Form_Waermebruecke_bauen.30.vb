@@ -53,7 +53,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Temp_Rahmen.AddPoint(Punkt(6))
             Temp_Rahmen.AddPoint(Punkt(7))
             Temp_Material = Auswahl_Material(2).AecMaterial
-            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.gross)
+            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.Coarse)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(2))
@@ -79,21 +79,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Temp_Rahmen.AddPoint(Punkt(16))
             Temp_Rahmen.AddPoint(Punkt(14))
             Temp_Material = Auswahl_Material(4).AecMaterial
-            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.tenuous, True)
+            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.Fine, True)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(16))
             Temp_Rahmen.AddPoint(Punkt(10))
             Temp_Rahmen.AddPoint(Punkt(8))
             Temp_Rahmen.AddPoint(Punkt(4))
-            Bauart.CreateHeatBoundary(BoundaryType.outside, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.HTB_OUTSIDE, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(15))
             Temp_Rahmen.AddPoint(Punkt(9))
             Temp_Rahmen.AddPoint(Punkt(5))
             Temp_Rahmen.AddPoint(Punkt(1))
-            Bauart.CreateHeatBoundary(BoundaryType.inside, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.HTB_INSIDE, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Bauart.CreateUValueSection(Punkt(17), Punkt(18), "U1", Wirkungslaenge(1))
 
@@ -101,10 +101,10 @@ Partial Public Class Form_Waermebruecke_bauen
 
             Select Case Berechungsart
                 Case 0, 1
-                    Bauart.CalculationType = eCalculationType.psiValue
+                    Bauart.CalculationType = eCalculationType.Simple_Psi
 
                 Case 2
-                    Bauart.CalculationType = eCalculationType.fRSI
+                    Bauart.CalculationType = eCalculationType.Optimal_Psi
 
             End Select
 
@@ -161,7 +161,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Temp_Rahmen.AddPoint(Punkt(11))
             Temp_Rahmen.AddPoint(Punkt(12))
             Temp_Material = Auswahl_Material(2).AecMaterial
-            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.gross)
+            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.Coarse)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(25))
@@ -197,21 +197,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Temp_Rahmen.AddPoint(Punkt(7))
             Temp_Rahmen.AddPoint(Punkt(8))
             Temp_Material = Auswahl_Material(5).AecMaterial
-            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.tenuous, True)
+            Bauart.CreateHeatArea(Temp_Rahmen, Temp_Material, , eMeshDensity.Fine, True)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(7))
             Temp_Rahmen.AddPoint(Punkt(20))
             Temp_Rahmen.AddPoint(Punkt(21))
             Temp_Rahmen.AddPoint(Punkt(22))
-            Bauart.CreateHeatBoundary(BoundaryType.outside, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.HTB_OUTSIDE, Temp_Rahmen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Temp_Rahmen = New Poly2
             Temp_Rahmen.AddPoint(Punkt(25))
             Temp_Rahmen.AddPoint(Punkt(26))
             Temp_Rahmen.AddPoint(Punkt(27))
             Temp_Rahmen.AddPoint(Punkt(6))
-            Bauart.CreateHeatBoundary(BoundaryType.inside, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Bauart.CreateHeatBoundary(BoundaryType.HTB_INSIDE, Temp_Rahmen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Bauart.CreateUValueSection(Punkt(96), Punkt(97), "U1", Wirkungslaenge(1))
 
@@ -221,10 +221,10 @@ Partial Public Class Form_Waermebruecke_bauen
             ' leaves CalculationType unassigned here.
             Select Case Berechungsart
                 Case 0, 1
-                    Bauart.CalculationType = eCalculationType.psiValue
+                    Bauart.CalculationType = eCalculationType.Simple_Psi
 
                 Case 2
-                    Bauart.CalculationType = eCalculationType.fRSI
+                    Bauart.CalculationType = eCalculationType.Optimal_Psi
 
             End Select
 

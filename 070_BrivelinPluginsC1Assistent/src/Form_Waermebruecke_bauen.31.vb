@@ -167,14 +167,14 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_1.AddPoint(Punkt(26))
         Polygon_1.AddPoint(Punkt(27))
         Polygon_1.AddPoint(Punkt(28))
-        _ThermDetail.CreateHeatArea(Polygon_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+        _ThermDetail.CreateHeatArea(Polygon_1, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Standard, False)
 
         Dim Polygon_2 As Poly2 = New Poly2
         Polygon_2.AddPoint(Punkt(15))
         Polygon_2.AddPoint(Punkt(16))
         Polygon_2.AddPoint(Punkt(17))
         Polygon_2.AddPoint(Punkt(18))
-        _ThermDetail.CreateHeatArea(Polygon_2, Auswahl_Material(2).AecMaterial, False, eMeshDensity.middle, False)
+        _ThermDetail.CreateHeatArea(Polygon_2, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Medium, False)
 
         Dim Polygon_3 As Poly2 = New Poly2
         Polygon_3.AddPoint(Punkt(9))
@@ -183,7 +183,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_3.AddPoint(Punkt(12))
         Polygon_3.AddPoint(Punkt(13))
         Polygon_3.AddPoint(Punkt(14))
-        _ThermDetail.CreateHeatArea(Polygon_3, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+        _ThermDetail.CreateHeatArea(Polygon_3, Auswahl_Material(1).AecMaterial, False, eMeshDensity.Standard, False)
 
         Dim Polygon_4 As Poly2 = New Poly2
         Polygon_4.AddPoint(Punkt(29))
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_4.AddPoint(Punkt(32))
         Polygon_4.AddPoint(Punkt(33))
         Polygon_4.AddPoint(Punkt(34))
-        _ThermDetail.CreateHeatArea(Polygon_4, Auswahl_Material(4).AecMaterial, False, eMeshDensity.middle, False)
+        _ThermDetail.CreateHeatArea(Polygon_4, Auswahl_Material(4).AecMaterial, False, eMeshDensity.Medium, False)
 
         Dim Polygon_5 As Poly2 = New Poly2
         Polygon_5.AddPoint(Punkt(19))
@@ -201,7 +201,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_5.AddPoint(Punkt(22))
         Polygon_5.AddPoint(Punkt(23))
         Polygon_5.AddPoint(Punkt(24))
-        _ThermDetail.CreateHeatArea(Polygon_5, Auswahl_Material(3).AecMaterial, False, eMeshDensity.middle, False)
+        _ThermDetail.CreateHeatArea(Polygon_5, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Standard, False)
 
 
         Dim Polygon_6 As Poly2 = New Poly2
@@ -209,7 +209,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_6.AddPoint(Punkt(36))
         Polygon_6.AddPoint(Punkt(37))
         Polygon_6.AddPoint(Punkt(38))
-        _ThermDetail.CreateHeatArea(Polygon_6, Auswahl_Material(7).AecMaterial, False, eMeshDensity.middle, False)
+        _ThermDetail.CreateHeatArea(Polygon_6, Auswahl_Material(7).AecMaterial, False, eMeshDensity.Standard, False)
 
         Dim Polygon_7 As Poly2 = New Poly2
         Polygon_7.AddPoint(Punkt(5))
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_7.AddPoint(Punkt(7))
         Polygon_7.AddPoint(Punkt(8))
         ' Only this area uses the fine mesh and passes True as the last argument.
-        _ThermDetail.CreateHeatArea(Polygon_7, Auswahl_Material(6).AecMaterial, False, eMeshDensity.tenuous, True)
+        _ThermDetail.CreateHeatArea(Polygon_7, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Fine, True)
 
         ' The exterior edge runs along the top of layer 4, down the right side of the jute strip,
         ' and on to the right end at height dicke_daemmung.
@@ -227,7 +227,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Aussenflaeche.AddPoint(Punkt(36))
         Polygon_Aussenflaeche.AddPoint(Punkt(7))
 
-        _ThermDetail.CreateHeatBoundary(BoundaryType.outside, Polygon_Aussenflaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        _ThermDetail.CreateHeatBoundary(BoundaryType.External, Polygon_Aussenflaeche, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 
         ' The interior edge runs along the underside of layer 1, up to the origin, then along y =
@@ -238,7 +238,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Innenflaeche.AddPoint(Punkt(4))
         Polygon_Innenflaeche.AddPoint(Punkt(6))
 
-        _ThermDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenflaeche, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        _ThermDetail.CreateHeatBoundary(BoundaryType.Internal, Polygon_Innenflaeche, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
         _ThermDetail.CreateUValueSection(Punkt(96), Punkt(97), "U1", Wirkungslaenge(1), 1.0)
@@ -250,11 +250,11 @@ Partial Public Class Form_Waermebruecke_bauen
         Select Case Berechnungsart
 
             Case 0, 1
-                _ThermDetail.CalculationType = eCalculationType.psiValue
+                _ThermDetail.CalculationType = eCalculationType.CalculationType_UFactor
 
 
             Case 2
-                _ThermDetail.CalculationType = eCalculationType.fRSI
+                _ThermDetail.CalculationType = eCalculationType.CalculationType_UEva
 
         End Select
 

@@ -50,7 +50,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(24))
             p2.AddPoint(Punkt(25))
             p2.AddPoint(Punkt(26))
-            pe.CreateHeatArea(p2, Auswahl_Material(1).AecMaterial, False, eMeshDensity.tenuous, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(1).AecMaterial, False, eMeshDensity._50, False)
 
             'Fläche: Material Nr. 2 (Dämmung)
             p2 = New Poly2
@@ -58,7 +58,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(14))
             p2.AddPoint(Punkt(15))
             p2.AddPoint(Punkt(16))
-            pe.CreateHeatArea(p2, Auswahl_Material(2).AecMaterial, False, eMeshDensity.gross, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(2).AecMaterial, False, eMeshDensity._200, False)
 
             'Fläche: Material Nr. 3 (Holzwerkstoffplatte)
             p2 = New Poly2
@@ -66,7 +66,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(18))
             p2.AddPoint(Punkt(19))
             p2.AddPoint(Punkt(20))
-            pe.CreateHeatArea(p2, Auswahl_Material(3).AecMaterial, False, eMeshDensity.tenuous, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(3).AecMaterial, False, eMeshDensity._50, False)
 
             'Fläche: Material Nr. 4 (Sparren Daemmung)
             p2 = New Poly2
@@ -74,7 +74,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(10))
             p2.AddPoint(Punkt(11))
             p2.AddPoint(Punkt(12))
-            pe.CreateHeatArea(p2, Auswahl_Material(4).AecMaterial, False, eMeshDensity.gross, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(4).AecMaterial, False, eMeshDensity._200, False)
 
             'Fläche: Material Nr. 5 (Glattstrich)
             p2 = New Poly2
@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(2))
             p2.AddPoint(Punkt(3))
             p2.AddPoint(Punkt(4))
-            pe.CreateHeatArea(p2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(5).AecMaterial, False, eMeshDensity._50, False)
 
             'Fläche: Material Nr. 6 (Fenster)
             p2 = New Poly2
@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(6))
             p2.AddPoint(Punkt(7))
             p2.AddPoint(Punkt(8))
-            pe.CreateHeatArea(p2, Auswahl_Material(6).AecMaterial, False, eMeshDensity.middle, True)
+            pe.CreateHeatArea(p2, Auswahl_Material(6).AecMaterial, False, eMeshDensity._100, True)
 
             'Neu eingefügt: Außenrandbedingung 1
             p2 = New Poly2
@@ -98,7 +98,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(19))
             p2.AddPoint(Punkt(18))
             p2.AddPoint(Punkt(7))
-            pe.CreateHeatBoundary(BoundaryType.outside,
+            pe.CreateHeatBoundary(BoundaryType.OutdoorClimate,
                                 p2, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp,
                                 RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -108,7 +108,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(22))
             p2.AddPoint(Punkt(23))
             p2.AddPoint(Punkt(6))
-            pe.CreateHeatBoundary(BoundaryType.inside,
+            pe.CreateHeatBoundary(BoundaryType.InnerClimate,
                                 p2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp,
                                 RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -120,11 +120,11 @@ Partial Public Class Form_Waermebruecke_bauen
             ' the calculation type as the view was created.
             Select Case Berechnungsart
                 Case 0 ' 1D
-                    pe.CalculationType = eCalculationType.psiValue
+                    pe.CalculationType = eCalculationType.Stationary2D
                 Case 1 ' 2D
-                    pe.CalculationType = eCalculationType.psiValue
+                    pe.CalculationType = eCalculationType.Stationary2D
                 Case 2 ' 3D
-                    pe.CalculationType = eCalculationType.fRSI
+                    pe.CalculationType = eCalculationType.Stationary3D
             End Select
 
             'Maßketten
@@ -333,7 +333,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(24))
             p2.AddPoint(Punkt(25))
             p2.AddPoint(Punkt(26))
-            pe.CreateHeatArea(p2, Auswahl_Material(1).AecMaterial, False, eMeshDensity.tenuous, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(1).AecMaterial, False, eMeshDensity._50, False)
 
             'Fläche: Material Nr. 2 (Dämmung)
             p2 = New Poly2
@@ -341,7 +341,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(14))
             p2.AddPoint(Punkt(15))
             p2.AddPoint(Punkt(16))
-            pe.CreateHeatArea(p2, Auswahl_Material(2).AecMaterial, False, eMeshDensity.gross, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(2).AecMaterial, False, eMeshDensity._200, False)
 
             'Fläche: Material Nr. 3 (Holzwerkstoffplatte)
             p2 = New Poly2
@@ -349,7 +349,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(18))
             p2.AddPoint(Punkt(19))
             p2.AddPoint(Punkt(20))
-            pe.CreateHeatArea(p2, Auswahl_Material(3).AecMaterial, False, eMeshDensity.tenuous, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(3).AecMaterial, False, eMeshDensity._50, False)
 
             'Fläche: Material Nr. 4 (Sparren-Dämmung)
             p2 = New Poly2
@@ -359,7 +359,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(30))
             ' In this detail, material 4 is the layer on top (points 27 to 30), and the wood strip
             ' 9 to 12 uses material 7. This matches the order of Materialien in Detail_54_Setzen.
-            pe.CreateHeatArea(p2, Auswahl_Material(4).AecMaterial, False, eMeshDensity.gross, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(4).AecMaterial, False, eMeshDensity._200, False)
 
             'Fläche: Material Nr. 7 (Holz)
             p2 = New Poly2
@@ -367,7 +367,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(10))
             p2.AddPoint(Punkt(11))
             p2.AddPoint(Punkt(12))
-            pe.CreateHeatArea(p2, Auswahl_Material(7).AecMaterial, False, eMeshDensity.gross, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(7).AecMaterial, False, eMeshDensity._200, False)
 
             'Fläche: Material Nr. 5 (Glattstrich)
             p2 = New Poly2
@@ -375,7 +375,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(2))
             p2.AddPoint(Punkt(3))
             p2.AddPoint(Punkt(4))
-            pe.CreateHeatArea(p2, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            pe.CreateHeatArea(p2, Auswahl_Material(5).AecMaterial, False, eMeshDensity._50, False)
 
             'Fläche: Material Nr. 6 (Fenster)
             p2 = New Poly2
@@ -383,7 +383,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(6))
             p2.AddPoint(Punkt(7))
             p2.AddPoint(Punkt(8))
-            pe.CreateHeatArea(p2, Auswahl_Material(6).AecMaterial, False, eMeshDensity.middle, True)
+            pe.CreateHeatArea(p2, Auswahl_Material(6).AecMaterial, False, eMeshDensity._100, True)
 
             'Neu eingefügt: Außenrandbedingung 1
             p2 = New Poly2
@@ -393,7 +393,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(29))
             p2.AddPoint(Punkt(28))
             p2.AddPoint(Punkt(7))
-            pe.CreateHeatBoundary(BoundaryType.outside,
+            pe.CreateHeatBoundary(BoundaryType.OutdoorClimate,
                                 p2, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp,
                                 RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -405,7 +405,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p2.AddPoint(Punkt(22))
             p2.AddPoint(Punkt(23))
             p2.AddPoint(Punkt(6))
-            pe.CreateHeatBoundary(BoundaryType.inside,
+            pe.CreateHeatBoundary(BoundaryType.InnerClimate,
                                 p2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp,
                                 RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -417,11 +417,11 @@ Partial Public Class Form_Waermebruecke_bauen
             ' the calculation type unchanged.
             Select Case Berechnungsart
                 Case 0 ' 1D
-                    pe.CalculationType = eCalculationType.psiValue
+                    pe.CalculationType = eCalculationType.Stationary2D
                 Case 1 ' 2D
-                    pe.CalculationType = eCalculationType.psiValue
+                    pe.CalculationType = eCalculationType.Stationary2D
                 Case 2 ' 3D
-                    pe.CalculationType = eCalculationType.fRSI
+                    pe.CalculationType = eCalculationType.Stationary3D
             End Select
 
             'Maßketten

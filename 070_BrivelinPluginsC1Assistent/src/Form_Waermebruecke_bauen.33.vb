@@ -165,7 +165,7 @@ Partial Public Class Form_Waermebruecke_bauen
         p14.AddPoint(Punkt(15))
         p14.AddPoint(Punkt(16))
         Dim Material_p14 As IAECMaterial = Auswahl_Material(4).AecMaterial
-        thermView.CreateHeatArea(p14, Material_p14, False, PsiTherm.eMeshDensity.middle)
+        thermView.CreateHeatArea(p14, Material_p14, False, PsiTherm.eMeshDensity.Normal)
 
         'Mauerwerk_2_712x316 (Fußboden/Estrich)
         Dim p18 As New Poly2
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
         p28.AddPoint(Punkt(27))
         p28.AddPoint(Punkt(28))
         Dim Material_p28 As IAECMaterial = Auswahl_Material(2).AecMaterial
-        thermView.CreateHeatArea(p28, Material_p28, False, PsiTherm.eMeshDensity.middle)
+        thermView.CreateHeatArea(p28, Material_p28, False, PsiTherm.eMeshDensity.Normal)
 
         'Mauerwerk_2_712x316 (Wand Betonrippe rechts)
         Dim p10 As New Poly2
@@ -203,7 +203,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Selectors 6, 7 and 8 are used on areas of fixed size: Override_Belag, Override and h_d.
         ' No thickness field changes them.
         Dim Material_p10 As IAECMaterial = Auswahl_Material(6).AecMaterial
-        thermView.CreateHeatArea(p10, Material_p10, False, PsiTherm.eMeshDensity.middle)
+        thermView.CreateHeatArea(p10, Material_p10, False, PsiTherm.eMeshDensity.Normal)
 
         'Mauerwerk_2_712x316 (Decke)
         Dim p02 As New Poly2
@@ -223,7 +223,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Material_p06 As IAECMaterial = Auswahl_Material(8).AecMaterial
         ' Only the slab area is meshed Fine; the others are meshed Normal or with the default
         ' call.
-        thermView.CreateHeatArea(p06, Material_p06, False, PsiTherm.eMeshDensity.tenuous, True)
+        thermView.CreateHeatArea(p06, Material_p06, False, PsiTherm.eMeshDensity.Fine, True)
 
         'Definieren Innen-/Außentemperaturfelder
         'Außentemperatur (Bereich oberhalb Dämmung)
@@ -234,7 +234,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The boundary runs along the top of layer 5 and then along the rest of the slab top to x
         ' = Breite. Both lie on y = h_d + d5 and y = h_d.
         clusterBoundaryBottom.AddPoint(Punkt(7))
-        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.outside, clusterBoundaryBottom, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.Opaque, clusterBoundaryBottom, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         'Innentemperatur (auch *P31] bis [P36])
         Dim clusterBoundaryRight As New Poly2
@@ -244,7 +244,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' The boundary runs along the bottom of material 1, up its right edge to y = 0, and along
         ' the slab underside to x = Breite.
         clusterBoundaryRight.AddPoint(Punkt(6))
-        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, clusterBoundaryRight, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        thermView.CreateHeatBoundary(PsiTherm.BoundaryType.Indoor, clusterBoundaryRight, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         'U-Wert Flächen konstruieren - ULib - LSHB
 
@@ -260,9 +260,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Item data 0 and 1 both select the simple check. Any value other than 0 to 2 leaves
             ' the view's calculation type unchanged.
             Case 0, 1
-                thermView.CalculationType = PsiTherm.eCalculationType.psiValue
+                thermView.CalculationType = PsiTherm.eCalculationType.SimpleHeatBridgeCheck
             Case 2
-                thermView.CalculationType = PsiTherm.eCalculationType.fRSI
+                thermView.CalculationType = PsiTherm.eCalculationType.UValueCalculation
         End Select
 
         'Dimensionieren-----------------------------------------------------------------------------------------

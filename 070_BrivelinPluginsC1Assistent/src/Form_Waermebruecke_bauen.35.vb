@@ -42,7 +42,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Auswahl_Material(1) to Auswahl_Material(7) are read here, so those selectors must
             ' already be initialised when this runs.
-            psiDetailElement.CreateHeatArea(heatAreaPo00, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+            psiDetailElement.CreateHeatArea(heatAreaPo00, Auswahl_Material(1).AecMaterial, False, eMeshDensity.Normal, False)
 
             'Wandanschluss
             Dim heatAreaPo50 As Poly2
@@ -52,7 +52,7 @@ Partial Public Class Form_Waermebruecke_bauen
             heatAreaPo50.AddPoint(Punkt(7))
             heatAreaPo50.AddPoint(Punkt(6))
 
-            psiDetailElement.CreateHeatArea(heatAreaPo50, Auswahl_Material(2).AecMaterial, False, eMeshDensity.veryTenuous, False)
+            psiDetailElement.CreateHeatArea(heatAreaPo50, Auswahl_Material(2).AecMaterial, False, eMeshDensity.VeryFine, False)
 
             Dim area10 As Poly2 = New Poly2
             area10.AddPoint(Punkt(3))
@@ -61,7 +61,7 @@ Partial Public Class Form_Waermebruecke_bauen
             area10.AddPoint(Punkt(25))
             area10.AddPoint(Punkt(27))
             area10.AddPoint(Punkt(19))
-            psiDetailElement.CreateHeatArea(area10, Auswahl_Material(3).AecMaterial, False, eMeshDensity.middle, False)
+            psiDetailElement.CreateHeatArea(area10, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Normal, False)
 
             'Zwischen Fensterrahmen unten und Beton Wand
             Dim area09 As Poly2 = New Poly2
@@ -69,7 +69,7 @@ Partial Public Class Form_Waermebruecke_bauen
             area09.AddPoint(Punkt(10))
             area09.AddPoint(Punkt(13))
             area09.AddPoint(Punkt(12))
-            psiDetailElement.CreateHeatArea(area09, Auswahl_Material(2).AecMaterial, False, eMeshDensity.tenuous, False)
+            psiDetailElement.CreateHeatArea(area09, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Fine, False)
 
             'Beton Wand unten
             Dim area08 As Poly2 = New Poly2
@@ -81,7 +81,7 @@ Partial Public Class Form_Waermebruecke_bauen
             area08.AddPoint(Punkt(22))
             area08.AddPoint(Punkt(20))
             area08.AddPoint(Punkt(13))
-            psiDetailElement.CreateHeatArea(area08, Auswahl_Material(2).AecMaterial, False, eMeshDensity.tenuous, False)
+            psiDetailElement.CreateHeatArea(area08, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Fine, False)
 
             'Fensterrahmen links
             Dim area19 As Poly2 = New Poly2
@@ -89,7 +89,7 @@ Partial Public Class Form_Waermebruecke_bauen
             area19.AddPoint(Punkt(10))
             area19.AddPoint(Punkt(20))
             area19.AddPoint(Punkt(21))
-            psiDetailElement.CreateHeatArea(area19, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            psiDetailElement.CreateHeatArea(area19, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Fine, False)
 
             'Fensteröffnung links
             Dim area06 As Poly2 = New Poly2
@@ -100,7 +100,7 @@ Partial Public Class Form_Waermebruecke_bauen
             area06.AddPoint(Punkt(22))
             area06.AddPoint(Punkt(21))
 
-            psiDetailElement.CreateHeatArea(area06, Auswahl_Material(6).AecMaterial, False, eMeshDensity.veryTenuous, False)
+            psiDetailElement.CreateHeatArea(area06, Auswahl_Material(6).AecMaterial, False, eMeshDensity.VeryFine, False)
 
             'Fensterrahmen rechts
             'Außenwand
@@ -110,21 +110,21 @@ Partial Public Class Form_Waermebruecke_bauen
             area01.AddPoint(Punkt(36))
             area01.AddPoint(Punkt(38))
             area01.AddPoint(Punkt(37))
-            psiDetailElement.CreateHeatArea(area01, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+            psiDetailElement.CreateHeatArea(area01, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Normal, False)
 
             Dim area02 As Poly2 = New Poly2
             area02.AddPoint(Punkt(5))
             area02.AddPoint(Punkt(34))
             area02.AddPoint(Punkt(39))
             area02.AddPoint(Punkt(37))
-            psiDetailElement.CreateHeatArea(area02, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            psiDetailElement.CreateHeatArea(area02, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Fine, False)
 
             Dim area04 As Poly2 = New Poly2
             area04.AddPoint(Punkt(36))
             area04.AddPoint(Punkt(38))
             area04.AddPoint(Punkt(39))
             area04.AddPoint(Punkt(40))
-            psiDetailElement.CreateHeatArea(area04, Auswahl_Material(4).AecMaterial, False, eMeshDensity.tenuous, False)
+            psiDetailElement.CreateHeatArea(area04, Auswahl_Material(4).AecMaterial, False, eMeshDensity.Fine, False)
 
             'Fenster
             Dim area18 As Poly2 = New Poly2
@@ -133,14 +133,14 @@ Partial Public Class Form_Waermebruecke_bauen
             area18.AddPoint(Punkt(32))
             area18.AddPoint(Punkt(31))
             ' This is the only area created with the last flag set to True.
-            psiDetailElement.CreateHeatArea(area18, Auswahl_Material(7).AecMaterial, False, eMeshDensity.tenuous, True)
+            psiDetailElement.CreateHeatArea(area18, Auswahl_Material(7).AecMaterial, False, eMeshDensity.Fine, True)
 
             Dim area31 As Poly2 = New Poly2
             area31.AddPoint(Punkt(27))
             area31.AddPoint(Punkt(29))
             area31.AddPoint(Punkt(30))
             area31.AddPoint(Punkt(28))
-            psiDetailElement.CreateHeatArea(area31, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            psiDetailElement.CreateHeatArea(area31, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Fine, False)
 
             Dim boundaryLine01 As Poly2 = New Poly2
             boundaryLine01.AddPoint(Punkt(4))
@@ -149,13 +149,13 @@ Partial Public Class Form_Waermebruecke_bauen
             boundaryLine01.AddPoint(Punkt(31))
             ' The outer edge is the only Temperature boundary. Both inner edges are Flux and share
             ' the RB_Innen_2 values, so changing those values changes both edges.
-            psiDetailElement.CreateHeatBoundary(BoundaryType.outside, boundaryLine01, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiDetailElement.CreateHeatBoundary(BoundaryType.Temperature, boundaryLine01, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim boundaryLine03 As Poly2 = New Poly2
             boundaryLine03.AddPoint(Punkt(1))
             boundaryLine03.AddPoint(Punkt(35))
             boundaryLine03.AddPoint(Punkt(40))
-            psiDetailElement.CreateHeatBoundary(BoundaryType.inside, boundaryLine03, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailElement.CreateHeatBoundary(BoundaryType.Flux, boundaryLine03, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim boundaryLine04 As Poly2 = New Poly2
             boundaryLine04.AddPoint(Punkt(33))
@@ -163,7 +163,7 @@ Partial Public Class Form_Waermebruecke_bauen
             boundaryLine04.AddPoint(Punkt(24))
             boundaryLine04.AddPoint(Punkt(26))
             boundaryLine04.AddPoint(Punkt(32))
-            psiDetailElement.CreateHeatBoundary(BoundaryType.inside, boundaryLine04, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailElement.CreateHeatBoundary(BoundaryType.Flux, boundaryLine04, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Wirkungslaenge(1) and Wirkungslaenge(2) belong to U1 and U2. They must be filled
             ' with Punkt(41) to Punkt(44).
@@ -174,11 +174,11 @@ Partial Public Class Form_Waermebruecke_bauen
             ' the new element had it.
             Select Case Berechungsart
                 Case 0 'm²K
-                    psiDetailElement.CalculationType = eCalculationType.psiValue
+                    psiDetailElement.CalculationType = eCalculationType.UValueGradient
                 Case 1 'mK
-                    psiDetailElement.CalculationType = eCalculationType.psiValue
+                    psiDetailElement.CalculationType = eCalculationType.UValueGradient
                 Case 2 'mm
-                    psiDetailElement.CalculationType = eCalculationType.fRSI
+                    psiDetailElement.CalculationType = eCalculationType.UValueMaxGradient
             End Select
 
             Call Masskette_einfuegen(psiDetailElement, Punkt(50), Punkt(51), -0.2, "AAW")

@@ -182,56 +182,56 @@ Partial Class Form_Waermebruecke_bauen
             ' slots filled before building.
             material = Auswahl_Material(7).AecMaterial
             ' Only this area passes True as the last argument. All other areas pass False.
-            psi.CreateHeatArea(k1Poly, material, False, PlugIns.PsiTherm.eMeshDensity.tenuous, True)
+            psi.CreateHeatArea(k1Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Fine, True)
 
             k2Poly.AddPoint(Punkt(5))
             k2Poly.AddPoint(Punkt(6))
             k2Poly.AddPoint(Punkt(7))
             k2Poly.AddPoint(Punkt(8))
             material = Auswahl_Material(8).AecMaterial
-            psi.CreateHeatArea(k2Poly, material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psi.CreateHeatArea(k2Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             k3Poly.AddPoint(Punkt(9)) ' Untersicht Dämmung 
             k3Poly.AddPoint(Punkt(10))
             k3Poly.AddPoint(Punkt(11))
             k3Poly.AddPoint(Punkt(12))
             material = Auswahl_Material(1).AecMaterial 'Luftdurchlässig erst einmal Beton
-            psi.CreateHeatArea(k3Poly, material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psi.CreateHeatArea(k3Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             k4Poly.AddPoint(Punkt(13)) ' Untersicht Dämmung 
             k4Poly.AddPoint(Punkt(14))
             k4Poly.AddPoint(Punkt(15))
             k4Poly.AddPoint(Punkt(16))
             material = Auswahl_Material(3).AecMaterial
-            psi.CreateHeatArea(k4Poly, material, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psi.CreateHeatArea(k4Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             k5Poly.AddPoint(Punkt(17)) ' Ständer 
             k5Poly.AddPoint(Punkt(18))
             k5Poly.AddPoint(Punkt(19))
             k5Poly.AddPoint(Punkt(20))
             material = Auswahl_Material(5).AecMaterial
-            psi.CreateHeatArea(k5Poly, material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psi.CreateHeatArea(k5Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             k6Poly.AddPoint(Punkt(21)) ' Wandfach 
             k6Poly.AddPoint(Punkt(22))
             k6Poly.AddPoint(Punkt(23))
             k6Poly.AddPoint(Punkt(24))
             material = Auswahl_Material(8).AecMaterial
-            psi.CreateHeatArea(k6Poly, material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psi.CreateHeatArea(k6Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             k7Poly.AddPoint(Punkt(25)) ' Dippel
             k7Poly.AddPoint(Punkt(26))
             k7Poly.AddPoint(Punkt(27))
             k7Poly.AddPoint(Punkt(28))
             material = Auswahl_Material(9).AecMaterial
-            psi.CreateHeatArea(k7Poly, material, False, PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            psi.CreateHeatArea(k7Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Superfine, False)
 
             k8Poly.AddPoint(Punkt(29)) ' Innerer Rahmen 
             k8Poly.AddPoint(Punkt(30))
             k8Poly.AddPoint(Punkt(31))
             k8Poly.AddPoint(Punkt(32))
             material = Auswahl_Material(6).AecMaterial
-            psi.CreateHeatArea(k8Poly, material, False, PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            psi.CreateHeatArea(k8Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Superfine, False)
 
             ' This is the only eight-corner area. Its outline runs from point 33 out to x = h and
             ' back along y = -d6 - Dippel.
@@ -244,42 +244,42 @@ Partial Class Form_Waermebruecke_bauen
             k9Poly.AddPoint(Punkt(39))
             k9Poly.AddPoint(Punkt(40))
             material = Auswahl_Material(1).AecMaterial
-            psi.CreateHeatArea(k9Poly, material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psi.CreateHeatArea(k9Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             k10Poly.AddPoint(Punkt(41)) ' Decke 
             k10Poly.AddPoint(Punkt(42))
             k10Poly.AddPoint(Punkt(43))
             k10Poly.AddPoint(Punkt(44))
             material = Auswahl_Material(2).AecMaterial
-            psi.CreateHeatArea(k10Poly, material, False, PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            psi.CreateHeatArea(k10Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Superfine, False)
 
             k11Poly.AddPoint(Punkt(45)) 'Bekiesung 
             k11Poly.AddPoint(Punkt(46))
             k11Poly.AddPoint(Punkt(47))
             k11Poly.AddPoint(Punkt(48))
             material = Auswahl_Material(1).AecMaterial
-            psi.CreateHeatArea(k11Poly, material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psi.CreateHeatArea(k11Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             k12Poly.AddPoint(Punkt(49)) ' Attika 
             k12Poly.AddPoint(Punkt(50))
             k12Poly.AddPoint(Punkt(51))
             k12Poly.AddPoint(Punkt(52))
             material = Auswahl_Material(8).AecMaterial
-            psi.CreateHeatArea(k12Poly, material, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psi.CreateHeatArea(k12Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Normal, False)
 
             k13Poly.AddPoint(Punkt(53)) ' Bekiesung
             k13Poly.AddPoint(Punkt(54))
             k13Poly.AddPoint(Punkt(55))
             k13Poly.AddPoint(Punkt(56))
             material = Auswahl_Material(5).AecMaterial
-            psi.CreateHeatArea(k13Poly, material, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psi.CreateHeatArea(k13Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             k14Poly.AddPoint(Punkt(57)) ' Antlitz 
             k14Poly.AddPoint(Punkt(58))
             k14Poly.AddPoint(Punkt(59))
             k14Poly.AddPoint(Punkt(60))
             material = Auswahl_Material(4).AecMaterial
-            psi.CreateHeatArea(k14Poly, material, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psi.CreateHeatArea(k14Poly, material, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             ' Definition der Randbedingung 
             Dim RBCP1 As New Poly2
@@ -314,9 +314,9 @@ Partial Class Form_Waermebruecke_bauen
             ' Any value other than 0, 1 or 2 leaves CalculationType as the new view set it.
             Select Case Berechnungsart
                 Case 0, 1
-                    psi.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    psi.CalculationType = PlugIns.PsiTherm.eCalculationType.ThermicCalculation
                 Case 2
-                    psi.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    psi.CalculationType = PlugIns.PsiTherm.eCalculationType.Both
             End Select
 
             ' Masskette 

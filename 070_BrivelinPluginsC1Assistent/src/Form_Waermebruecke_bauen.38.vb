@@ -43,7 +43,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Selectors are 1-based. Some layers reuse a selector: areas 4 and 7 take 2 and 5, 9
             ' and 10 take 5, 11 takes 4. Editing one selector therefore changes several areas.
             Dim Material_1 As IAECMaterial = Auswahl_Material(1).AecMaterial
-            psi_detail.CreateHeatArea(polygon1, Material_1, False, eMeshDensity.middle, False)
+            psi_detail.CreateHeatArea(polygon1, Material_1, False, eMeshDensity.[Default], False)
 
             ' Heizfläche 2
             Dim polygon2 As New Poly2()
@@ -53,7 +53,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon2.AddPoint(Punkt(6))
 
             Dim Material_2 As IAECMaterial = Auswahl_Material(2).AecMaterial
-            psi_detail.CreateHeatArea(polygon2, Material_2, False, eMeshDensity.tenuous, False)
+            psi_detail.CreateHeatArea(polygon2, Material_2, False, eMeshDensity.Fine, False)
 
             ' Heizfläche 3
             Dim polygon3 As New Poly2()
@@ -63,7 +63,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon3.AddPoint(Punkt(19))
 
             Dim Material_3 As IAECMaterial = Auswahl_Material(3).AecMaterial
-            psi_detail.CreateHeatArea(polygon3, Material_3, False, eMeshDensity.middle, False)
+            psi_detail.CreateHeatArea(polygon3, Material_3, False, eMeshDensity.[Default], False)
 
             ' Heizfläche 4
             Dim polygon4 As New Poly2()
@@ -73,7 +73,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon4.AddPoint(Punkt(12))
 
             Dim Material_4 As IAECMaterial = Auswahl_Material(2).AecMaterial
-            psi_detail.CreateHeatArea(polygon4, Material_4, False, eMeshDensity.gross, False)
+            psi_detail.CreateHeatArea(polygon4, Material_4, False, eMeshDensity.Coarse, False)
 
             ' Heizfläche 5
             Dim polygon5 As New Poly2()
@@ -83,7 +83,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon5.AddPoint(Punkt(14))
 
             Dim Material_5 As IAECMaterial = Auswahl_Material(5).AecMaterial
-            psi_detail.CreateHeatArea(polygon5, Material_5, False, eMeshDensity.gross, False)
+            psi_detail.CreateHeatArea(polygon5, Material_5, False, eMeshDensity.Coarse, False)
 
             ' Heizfläche 6
             Dim polygon6 As New Poly2()
@@ -93,7 +93,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon6.AddPoint(Punkt(34))
 
             Dim Material_6 As IAECMaterial = Auswahl_Material(6).AecMaterial
-            psi_detail.CreateHeatArea(polygon6, Material_6, False, eMeshDensity.tenuous, False)
+            psi_detail.CreateHeatArea(polygon6, Material_6, False, eMeshDensity.Fine, False)
 
             ' Heizfläche 7
             Dim polygon7 As New Poly2()
@@ -109,7 +109,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon7.AddPoint(Punkt(20))
 
             Dim Material_7 As IAECMaterial = Auswahl_Material(5).AecMaterial
-            psi_detail.CreateHeatArea(polygon7, Material_7, False, eMeshDensity.gross, False)
+            psi_detail.CreateHeatArea(polygon7, Material_7, False, eMeshDensity.Coarse, False)
 
             ' Heizfläche 8
             If CSng(Wert_Rollladennische.Text) <= 1 Then
@@ -122,7 +122,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 polygon8.AddPoint(Punkt(29))
 
                 Dim Material_8 As IAECMaterial = Auswahl_Material(8).AecMaterial
-                psi_detail.CreateHeatArea(polygon8, Material_8, False, eMeshDensity.gross, False)
+                psi_detail.CreateHeatArea(polygon8, Material_8, False, eMeshDensity.Coarse, False)
             End If
 
             ' --- Heizfläche 9
@@ -133,7 +133,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon9.AddPoint(Punkt(37))
 
             Dim Material_9 As IAECMaterial = Auswahl_Material(5).AecMaterial
-            psi_detail.CreateHeatArea(polygon9, Material_9, False, eMeshDensity.middle, False)
+            psi_detail.CreateHeatArea(polygon9, Material_9, False, eMeshDensity.[Default], False)
 
             ' --- Heizfläche 10
             Dim polygon10 As New Poly2()
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon10.AddPoint(Punkt(37))
 
             Dim Material_10 As IAECMaterial = Auswahl_Material(5).AecMaterial
-            psi_detail.CreateHeatArea(polygon10, Material_10, False, eMeshDensity.gross, False)
+            psi_detail.CreateHeatArea(polygon10, Material_10, False, eMeshDensity.Coarse, False)
 
             ' --- Heizfläche 11
             Dim polygon11 As New Poly2()
@@ -153,7 +153,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon11.AddPoint(Punkt(40))
 
             Dim Material_11 As IAECMaterial = Auswahl_Material(4).AecMaterial
-            psi_detail.CreateHeatArea(polygon11, Material_11, False, eMeshDensity.gross, False)
+            psi_detail.CreateHeatArea(polygon11, Material_11, False, eMeshDensity.Coarse, False)
 
 
             ' -------- Glas
@@ -165,7 +165,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             Dim Material_12 As IAECMaterial = Auswahl_Material(7).AecMaterial
             ' Only the glazing passes True as the last argument; every other area passes False.
-            psi_detail.CreateHeatArea(polygon12, Material_12, False, eMeshDensity.gross, True)
+            psi_detail.CreateHeatArea(polygon12, Material_12, False, eMeshDensity.Coarse, True)
 
 
             ' -------- Wärmedurchgangsrandbedingung RB_1 Raum - Raumluft
@@ -190,14 +190,14 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Only this boundary uses the outer set of boundary values. Both interior boundaries
             ' below share RB_Innen_2.
-            psi_detail.CreateHeatBoundary(BoundaryType.outside, polygon13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psi_detail.CreateHeatBoundary(BoundaryType.ThermalDurchgang, polygon13, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim polygon14 As New Poly2()
             polygon14.AddPoint(Punkt(1))
             polygon14.AddPoint(Punkt(35))
             polygon14.AddPoint(Punkt(40))
 
-            psi_detail.CreateHeatBoundary(BoundaryType.inside, polygon14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail.CreateHeatBoundary(BoundaryType.Raumluft, polygon14, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim polygon15 As New Poly2()
             polygon15.AddPoint(Punkt(33))
@@ -206,7 +206,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polygon15.AddPoint(Punkt(26))
             polygon15.AddPoint(Punkt(32))
 
-            psi_detail.CreateHeatBoundary(BoundaryType.inside, polygon15, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail.CreateHeatBoundary(BoundaryType.Raumluft, polygon15, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim P1 = Punkt(41)
             Dim P2 = Punkt(42)
@@ -223,17 +223,17 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Berechungsart = Insulated 
             If Auswahl_Art_Berechnung = 0 Then
-                psi_detail.CalculationType = eCalculationType.psiValue
+                psi_detail.CalculationType = eCalculationType.Insulated
             End If
 
             ' Berechungsart = Insulated 
             If Auswahl_Art_Berechnung = 1 Then
-                psi_detail.CalculationType = eCalculationType.psiValue
+                psi_detail.CalculationType = eCalculationType.Insulated
             End If
 
             ' Berechungsart = ExtendedReference 
             If Auswahl_Art_Berechnung = 2 Then
-                psi_detail.CalculationType = eCalculationType.fRSI
+                psi_detail.CalculationType = eCalculationType.ExtendedReference
             End If
 
             ' Both chains use the same -0.2 offset, so they line up side by side.

@@ -110,7 +110,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim origin_material11 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
             ' The two full material-5 wall parts are meshed at Low_Density, while the material-5
             ' block inside the slab band uses Default_Intern.
-            view.CreateHeatArea(a_Area, origin_material11, , eMeshDensity.gross)
+            view.CreateHeatArea(a_Area, origin_material11, , eMeshDensity.Low_Density)
 
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
@@ -119,7 +119,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(5), Y_Punkt(4)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
             Dim origin_material2 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material2, , eMeshDensity.gross)
+            view.CreateHeatArea(a_Area, origin_material2, , eMeshDensity.Low_Density)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(4)))
@@ -127,7 +127,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(2), Y_Punkt(5)))
             Dim origin_material3 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(5).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material3, , eMeshDensity.middle)
+            view.CreateHeatArea(a_Area, origin_material3, , eMeshDensity.Default_Intern)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
@@ -148,7 +148,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
             Dim origin_material5 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(3).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material5, , eMeshDensity.gross)
+            view.CreateHeatArea(a_Area, origin_material5, , eMeshDensity.Low_Density)
 
 
             'Randbedingung
@@ -169,7 +169,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(6)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(6), Y_Punkt(6)))
             Dim origin_material7 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material7, , eMeshDensity.middle)
+            view.CreateHeatArea(a_Area, origin_material7, , eMeshDensity.Default_Intern)
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(6)))
@@ -177,7 +177,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(8), Y_Punkt(7)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(7), Y_Punkt(7)))
             Dim origin_material8 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(1).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material8, , eMeshDensity.middle)
+            view.CreateHeatArea(a_Area, origin_material8, , eMeshDensity.Default_Intern)
 
 
             a_Area = New Torvolio.CyMath.Geo2D.Poly2
@@ -188,7 +188,7 @@ Partial Public Class Form_Waermebruecke_bauen
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(4), Y_Punkt(5)))
             a_Area.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(3), Y_Punkt(5)))
             Dim origin_material9 As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(2).AecMaterial
-            view.CreateHeatArea(a_Area, origin_material9, , eMeshDensity.middle)
+            view.CreateHeatArea(a_Area, origin_material9, , eMeshDensity.Default_Intern)
 
             'Innnere
 
@@ -230,7 +230,7 @@ RB_Innen_2_f_Rs)
             ' on the top, bottom or right edges.
             outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(1)))
             outside1.AddPoint(New Torvolio.CyMath.Vector2(X_Punkt(1), Y_Punkt(8)))
-            view.CreateHeatBoundary(BoundaryType.outside, outside1, _
+            view.CreateHeatBoundary(BoundaryType.Outside1, outside1, _
 RB_Aussen_1_Farbe, _
 RB_Aussen_1_Text, _
 RB_Aussen_1_Psi_Temp, _
@@ -249,9 +249,9 @@ RB_Aussen_1_f_Rs)
             ' view's setting unchanged.
             Select Case Auswahl_Berechungsart
                 Case 0 ' Berechnet AAW Warmeverlust
-                    view.CalculationType = eCalculationType.psiValue
+                    view.CalculationType = eCalculationType.Flaechenbezogen
                 Case 2
-                    view.CalculationType = eCalculationType.fRSI
+                    view.CalculationType = eCalculationType.Gesamt
             End Select
             ' Mass -> Dicke Wand
             Masskette_einfuegen(view, Punkt(50), Punkt(53), -0.2, "AAW")

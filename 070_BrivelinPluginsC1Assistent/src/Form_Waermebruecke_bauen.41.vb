@@ -226,7 +226,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			' Mesh density follows the material selector. Selectors 1, 3 and 6 (boards, 0.0125
 			' by default) use VeryFine; selectors 2, 4 and 5 use Fine. Keep this pairing when
 			' changing an area's material.
-			aDetailView.CreateHeatArea(aPolygonHeatArea1, UserMaterial1, False, eMeshDensity.veryTenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea1, UserMaterial1, False, eMeshDensity.VeryFine, False)
 
 			' heat area 2
 			Dim aPolygonHeatArea2 As New Poly2()
@@ -239,7 +239,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			' Heat areas pick selectors by material role, not by area number. Area 2 is the
 			' timber strip and takes selector 4.
 			UserMaterial2 = Auswahl_Material(4).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea2, UserMaterial2, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea2, UserMaterial2, False, eMeshDensity.Fine, False)
 
 			' heat area 3
 			Dim aPolygonHeatArea3 As New Poly2()
@@ -250,7 +250,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial3 As IAECMaterial
 			UserMaterial3 = Auswahl_Material(2).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea3, UserMaterial3, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea3, UserMaterial3, False, eMeshDensity.Fine, False)
 
 			' heat area 4
 			Dim aPolygonHeatArea4 As New Poly2()
@@ -261,7 +261,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial4 As IAECMaterial
 			UserMaterial4 = Auswahl_Material(3).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea4, UserMaterial4, False, eMeshDensity.veryTenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea4, UserMaterial4, False, eMeshDensity.VeryFine, False)
 
 			' heat area 5
 			Dim aPolygonHeatArea5 As New Poly2()
@@ -272,7 +272,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial5 As IAECMaterial
 			UserMaterial5 = Auswahl_Material(6).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea5, UserMaterial5, False, eMeshDensity.veryTenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea5, UserMaterial5, False, eMeshDensity.VeryFine, False)
 
 			' heat area 6
 			Dim aPolygonHeatArea6 As New Poly2()
@@ -283,7 +283,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial6 As IAECMaterial
 			UserMaterial6 = Auswahl_Material(5).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea6, UserMaterial6, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea6, UserMaterial6, False, eMeshDensity.Fine, False)
 
 			' heat area 7
 			Dim aPolygonHeatArea7 As New Poly2()
@@ -294,7 +294,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial7 As IAECMaterial
 			UserMaterial7 = Auswahl_Material(6).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea7, UserMaterial7, False, eMeshDensity.veryTenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea7, UserMaterial7, False, eMeshDensity.VeryFine, False)
 
 			' heat area 8
 			Dim aPolygonHeatArea8 As New Poly2()
@@ -305,7 +305,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial8 As IAECMaterial
 			UserMaterial8 = Auswahl_Material(6).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea8, UserMaterial8, False, eMeshDensity.veryTenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea8, UserMaterial8, False, eMeshDensity.VeryFine, False)
 
 			' heat area 9
 			Dim aPolygonHeatArea9 As New Poly2()
@@ -316,7 +316,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial9 As IAECMaterial
 			UserMaterial9 = Auswahl_Material(5).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea9, UserMaterial9, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea9, UserMaterial9, False, eMeshDensity.Fine, False)
 
 
 			' heat area 10
@@ -328,7 +328,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial10 As IAECMaterial
 			UserMaterial10 = Auswahl_Material(5).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea10, UserMaterial10, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea10, UserMaterial10, False, eMeshDensity.Fine, False)
 
 			' heat area 11
 			Dim aPolygonHeatArea11 As New Poly2()
@@ -339,7 +339,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial11 As IAECMaterial
 			UserMaterial11 = Auswahl_Material(4).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea11, UserMaterial11, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea11, UserMaterial11, False, eMeshDensity.Fine, False)
 
 			' heat area 12
 			Dim aPolygonHeatArea12 As New Poly2()
@@ -350,7 +350,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial12 As IAECMaterial
 			UserMaterial12 = Auswahl_Material(5).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea12, UserMaterial12, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea12, UserMaterial12, False, eMeshDensity.Fine, False)
 
 			' heat area 13
 			Dim aPolygonHeatArea13 As New Poly2()
@@ -361,7 +361,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial13 As IAECMaterial
 			UserMaterial13 = Auswahl_Material(4).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea13, UserMaterial13, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea13, UserMaterial13, False, eMeshDensity.Fine, False)
 
 			' heat area 14
 			Dim aPolygonHeatArea14 As New Poly2()
@@ -372,7 +372,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial14 As IAECMaterial
 			UserMaterial14 = Auswahl_Material(2).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea14, UserMaterial14, False, eMeshDensity.tenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea14, UserMaterial14, False, eMeshDensity.Fine, False)
 
 			' heat area 15
 			Dim aPolygonHeatArea15 As New Poly2()
@@ -383,7 +383,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial15 As IAECMaterial
 			UserMaterial15 = Auswahl_Material(6).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea15, UserMaterial15, False, eMeshDensity.veryTenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea15, UserMaterial15, False, eMeshDensity.VeryFine, False)
 
 			' heat area 16
 			Dim aPolygonHeatArea16 As New Poly2()
@@ -394,14 +394,14 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Dim UserMaterial16 As IAECMaterial
 			UserMaterial16 = Auswahl_Material(6).AecMaterial
-			aDetailView.CreateHeatArea(aPolygonHeatArea16, UserMaterial16, False, eMeshDensity.veryTenuous, False)
+			aDetailView.CreateHeatArea(aPolygonHeatArea16, UserMaterial16, False, eMeshDensity.VeryFine, False)
 
 			' Rbedingung1 erstellen
 			Dim RbPoly1 As New Poly2()
 			RbPoly1.AddPoint(Punkt(15))
 			RbPoly1.AddPoint(Punkt(16))
 			' External boundary along the whole outer face of layer 3, from +Temp to -Temp.
-			aDetailView.CreateHeatBoundary(BoundaryType.outside, RbPoly1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+			aDetailView.CreateHeatBoundary(BoundaryType.ExternalHeat, RbPoly1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 			' Rbedingung2 erstellen
 			Dim RbPoly2 As New Poly2()
@@ -410,7 +410,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			RbPoly2.AddPoint(Punkt(2))
 			RbPoly2.AddPoint(Punkt(28))
 			RbPoly2.AddPoint(Punkt(27))
-			aDetailView.CreateHeatBoundary(BoundaryType.inside, RbPoly2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+			aDetailView.CreateHeatBoundary(BoundaryType.InternalTemperature, RbPoly2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			' Rbedingung3 erstellen
 			Dim RbPoly3 As New Poly2()
@@ -420,7 +420,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			RbPoly3.AddPoint(Punkt(62))
 			RbPoly3.AddPoint(Punkt(61))
 			RbPoly3.AddPoint(Punkt(58))
-			aDetailView.CreateHeatBoundary(BoundaryType.inside, RbPoly3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+			aDetailView.CreateHeatBoundary(BoundaryType.InternalTemperature, RbPoly3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			' U - Wert erstellen
 			aDetailView.CreateUValueSection(Punkt(98), Punkt(99), "U1", Wirkungslaenge(1), 1.0)
@@ -430,7 +430,7 @@ Partial Public Class Form_Waermebruecke_bauen
 				' Item data 0 and 1 both select U-value mode. Any other value leaves
 				' CalculationType as the view was created.
 				Case 0, 1
-					aDetailView.CalculationType = eCalculationType.psiValue
+					aDetailView.CalculationType = eCalculationType.UValue
 				Case 2
 					aDetailView.CalculationType = eCalculationType.PsiValue
 			End Select

@@ -60,7 +60,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Each zone is a four-point polygon on consecutive Punkt indices, in outline order.
         ' Selectors are 1-based. This routine reads selectors 1 to 7 and never selector 8.
         Dim Mat_1 As IAECMaterial = Auswahl_Material(1).AecMaterial
-        psi_View.CreateHeatArea(Poly_1, Mat_1, False, eMeshDensity.middle, False)
+        psi_View.CreateHeatArea(Poly_1, Mat_1, False, eMeshDensity.Normal, False)
 
 
         'Dämmung oben
@@ -72,7 +72,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_3.AddPoint(Punkt(8))
         Dim Mat_3 As IAECMaterial = Auswahl_Material(5).AecMaterial
         ' Insulation and fibre-board zones use a coarse mesh. Solid layers use the normal one.
-        psi_View.CreateHeatArea(Poly_3, Mat_3, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_3, Mat_3, False, eMeshDensity.Coarse, False)
         'Oben 1S01
         Dim Poly_5 As New Poly2
         Poly_5.AddPoint(Punkt(9))
@@ -80,7 +80,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_5.AddPoint(Punkt(11))
         Poly_5.AddPoint(Punkt(12))
         Dim Mat_5 As IAECMaterial = Auswahl_Material(2).AecMaterial
-        psi_View.CreateHeatArea(Poly_5, Mat_5, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_5, Mat_5, False, eMeshDensity.Coarse, False)
         'oben links
         Dim Poly_99 As New Poly2
         Poly_99.AddPoint(Punkt(13))
@@ -88,7 +88,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_99.AddPoint(Punkt(15))
         Poly_99.AddPoint(Punkt(16))
         Dim Mat_99 As IAECMaterial = Auswahl_Material(3).AecMaterial
-        psi_View.CreateHeatArea(Poly_99, Mat_99, False, eMeshDensity.middle, False)
+        psi_View.CreateHeatArea(Poly_99, Mat_99, False, eMeshDensity.Normal, False)
 
         ' linke Anschlußschicht
         Dim Poly_6 As New Poly2
@@ -97,7 +97,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_6.AddPoint(Punkt(19))
         Poly_6.AddPoint(Punkt(20))
         Dim Mat_6 As IAECMaterial = Auswahl_Material(7).AecMaterial
-        psi_View.CreateHeatArea(Poly_6, Mat_6, False, eMeshDensity.middle, False)
+        psi_View.CreateHeatArea(Poly_6, Mat_6, False, eMeshDensity.Normal, False)
 
         'rechts oben 1S01
         Dim Poly_7 As New Poly2
@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_7.AddPoint(Punkt(23))
         Poly_7.AddPoint(Punkt(24))
         Dim Mat_7 As IAECMaterial = Auswahl_Material(6).AecMaterial
-        psi_View.CreateHeatArea(Poly_7, Mat_7, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_7, Mat_7, False, eMeshDensity.Coarse, False)
         ' Anschlußebene rechts "1S01
         Dim Poly_8 As New Poly2
         Poly_8.AddPoint(Punkt(25))
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_8.AddPoint(Punkt(27))
         Poly_8.AddPoint(Punkt(28))
         Dim Mat_8 As IAECMaterial = Auswahl_Material(7).AecMaterial
-        psi_View.CreateHeatArea(Poly_8, Mat_8, False, eMeshDensity.middle, False)
+        psi_View.CreateHeatArea(Poly_8, Mat_8, False, eMeshDensity.Normal, False)
         'Dämmung Links
         Dim Poly_10 As New Poly2
         Poly_10.AddPoint(Punkt(29))
@@ -122,7 +122,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_10.AddPoint(Punkt(31))
         Poly_10.AddPoint(Punkt(32))
         Dim Mat_10 As IAECMaterial = Auswahl_Material(7).AecMaterial
-        psi_View.CreateHeatArea(Poly_10, Mat_10, False, eMeshDensity.middle, False)
+        psi_View.CreateHeatArea(Poly_10, Mat_10, False, eMeshDensity.Normal, False)
         '1S Holzfaser rechts
         Dim Poly_11 As New Poly2
         Poly_11.AddPoint(Punkt(33))
@@ -130,7 +130,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_11.AddPoint(Punkt(35))
         Poly_11.AddPoint(Punkt(36))
         Dim Mat_11 As IAECMaterial = Auswahl_Material(6).AecMaterial
-        psi_View.CreateHeatArea(Poly_11, Mat_11, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_11, Mat_11, False, eMeshDensity.Coarse, False)
         '1S Holzfaser unten
         Dim Poly_12 As New Poly2
         Poly_12.AddPoint(Punkt(37))
@@ -138,7 +138,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_12.AddPoint(Punkt(39))
         Poly_12.AddPoint(Punkt(40))
         Dim Mat_12 As IAECMaterial = Auswahl_Material(6).AecMaterial
-        psi_View.CreateHeatArea(Poly_12, Mat_12, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_12, Mat_12, False, eMeshDensity.Coarse, False)
         'Dämmung unten
         Dim Poly_13 As New Poly2
         Poly_13.AddPoint(Punkt(41))
@@ -146,7 +146,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_13.AddPoint(Punkt(43))
         Poly_13.AddPoint(Punkt(44))
         Dim Mat_13 As IAECMaterial = Auswahl_Material(5).AecMaterial
-        psi_View.CreateHeatArea(Poly_13, Mat_13, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_13, Mat_13, False, eMeshDensity.Coarse, False)
         '1S Holzfaser unten
         Dim Poly_14 As New Poly2
         Poly_14.AddPoint(Punkt(45))
@@ -154,7 +154,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_14.AddPoint(Punkt(47))
         Poly_14.AddPoint(Punkt(48))
         Dim Mat_14 As IAECMaterial = Auswahl_Material(6).AecMaterial
-        psi_View.CreateHeatArea(Poly_14, Mat_14, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_14, Mat_14, False, eMeshDensity.Coarse, False)
         'Dämmung Mitte oben
         Dim Poly_9 As New Poly2
         Poly_9.AddPoint(Punkt(49))
@@ -162,7 +162,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_9.AddPoint(Punkt(51))
         Poly_9.AddPoint(Punkt(52))
         Dim Mat_9 As IAECMaterial = Auswahl_Material(5).AecMaterial
-        psi_View.CreateHeatArea(Poly_9, Mat_9, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_9, Mat_9, False, eMeshDensity.Coarse, False)
 
         'Oben 1S01
         Dim Poly_4 As New Poly2
@@ -171,7 +171,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_4.AddPoint(Punkt(55))
         Poly_4.AddPoint(Punkt(56))
         Dim Mat_4 As IAECMaterial = Auswahl_Material(2).AecMaterial
-        psi_View.CreateHeatArea(Poly_4, Mat_4, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_4, Mat_4, False, eMeshDensity.Coarse, False)
         'Dämmung Mitte oben
         Dim Poly_15 As New Poly2
         Poly_15.AddPoint(Punkt(57))
@@ -179,7 +179,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_15.AddPoint(Punkt(59))
         Poly_15.AddPoint(Punkt(60))
         Dim Mat_15 As IAECMaterial = Auswahl_Material(7).AecMaterial
-        psi_View.CreateHeatArea(Poly_15, Mat_15, False, eMeshDensity.middle, False)
+        psi_View.CreateHeatArea(Poly_15, Mat_15, False, eMeshDensity.Normal, False)
         'Dämmung Mitte oben
         Dim Poly_17 As New Poly2
         Poly_17.AddPoint(Punkt(61))
@@ -187,7 +187,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_17.AddPoint(Punkt(63))
         Poly_17.AddPoint(Punkt(64))
         Dim Mat_17 As IAECMaterial = Auswahl_Material(7).AecMaterial
-        psi_View.CreateHeatArea(Poly_17, Mat_17, False, eMeshDensity.middle, False)
+        psi_View.CreateHeatArea(Poly_17, Mat_17, False, eMeshDensity.Normal, False)
         ' Holzfaserplatte unten
         Dim Poly_18 As New Poly2
         Poly_18.AddPoint(Punkt(65))
@@ -195,7 +195,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_18.AddPoint(Punkt(67))
         Poly_18.AddPoint(Punkt(68))
         Dim Mat_18 As IAECMaterial = Auswahl_Material(4).AecMaterial
-        psi_View.CreateHeatArea(Poly_18, Mat_18, False, eMeshDensity.gross, False)
+        psi_View.CreateHeatArea(Poly_18, Mat_18, False, eMeshDensity.Coarse, False)
 
         #End Region
         #End Region
@@ -239,9 +239,9 @@ Partial Public Class Form_Waermebruecke_bauen
         ' calculation type untouched.
         Select Case (WLG)
             Case 0, 1
-                psi_View.CalculationType = eCalculationType.psiValue
+                psi_View.CalculationType = eCalculationType.Uniform
             Case 2
-                psi_View.CalculationType = eCalculationType.fRSI
+                psi_View.CalculationType = eCalculationType.TwoDim
         End Select
 
         #End Region

@@ -63,7 +63,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(3).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' Aussenes Eck linke Hälfte
@@ -79,7 +79,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(6).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             ' Aussenes Eck rechte Hälfte
             SPoly = New Poly2
@@ -92,7 +92,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(4).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Aussenes Fensterbankeck
@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(5).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' Aussenes Fensterstockeck
@@ -120,7 +120,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(8).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' Aussenes Fensterstocksohleck
@@ -134,7 +134,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(7).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Aussenes Fensterkerneck
@@ -148,7 +148,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(8).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' Aussenes Fensteraufsatzeck
@@ -162,7 +162,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(8).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' Aussenes Fenstersohleck
@@ -176,7 +176,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(7).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Inneres Sohleck
@@ -191,7 +191,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(7).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Innerer Anschlussestrich
@@ -205,7 +205,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(6).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Lambdaübergang am oberen Sturzbauteilende
@@ -219,7 +219,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(7).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Lambdaübergang am unteren Sturzbauteilende
@@ -233,7 +233,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(6).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Lambdaübergang am oberen Fensterbankbauteilende
@@ -247,7 +247,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(4).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' Lambdaübergang am unteren Fensterbankbauteilende
@@ -261,7 +261,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(8).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' Lambdaübergang am unteren Fensterstockbauteilende
@@ -275,7 +275,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(8).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' Lambdaübergang am oberen Fensterstockbauteilende
@@ -289,7 +289,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(1).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*************************************************************
             ' oberer Mauerwerksklotz
@@ -303,7 +303,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(2).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             ' unterer Mauerwerksklotz
@@ -317,7 +317,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(2).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.veryTenuous, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Feinstnetz, False)
 
             '*************************************************************
             'Dämmung am unteren Eck
@@ -331,7 +331,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Material = Auswahl_Material(1).AecMaterial
 
             ' Fläche erzeugen
-            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.middle, False)
+            NeuerNode.CreateHeatArea(SPoly, Material, False, eMeshDensity.Standard, False)
 
             '*******************************************************************
             'Bauteilanschlüsse einfügen
@@ -343,7 +343,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand.AddPoint(Punkt(16))
 
             ' Randbedingung erzeugen
-            NeuerNode.CreateHeatBoundary(BoundaryType.outside, Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            NeuerNode.CreateHeatBoundary(BoundaryType.Aussen, Rand, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Sohlbauteilende innen
             Rand = New Poly2
@@ -355,7 +355,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand.AddPoint(Punkt(27))
 
             ' Randbedingung erzeugen
-            NeuerNode.CreateHeatBoundary(BoundaryType.inside, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuerNode.CreateHeatBoundary(BoundaryType.Innen, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Fensterbankbauteilende innen
             Rand = New Poly2
@@ -367,7 +367,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand.AddPoint(Punkt(66))
 
             ' Randbedingung erzeugen
-            NeuerNode.CreateHeatBoundary(BoundaryType.inside, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuerNode.CreateHeatBoundary(BoundaryType.Innen, Rand, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '*******************************************************************
             ' U-Wert Schnitt für 3D-Berechnung
@@ -380,10 +380,10 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' leaves CalculationType as CreatePsiThermView set it.
                 Case 0, 1
                     ' oc = 1 (nur Lambdaübergang 2D)
-                    NeuerNode.CalculationType = eCalculationType.psiValue
+                    NeuerNode.CalculationType = eCalculationType.Psi_Lambda_2D
                 Case 2
                     ' oc = 3 (Lambdaübergang 2D und Wärmbrückenverlustkoeffizient 3D)
-                    NeuerNode.CalculationType = eCalculationType.fRSI
+                    NeuerNode.CalculationType = eCalculationType.Psi_U_3D
             End Select
 
             '**********************************************************************

@@ -148,7 +148,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(6))
             .AddPoint(Punkt(5))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(4).AecMaterial, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(4).AecMaterial, False, eMeshDensity.Coarse, False)
 
         ' Estrich
         poly = New Poly2
@@ -158,7 +158,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(8))
             .AddPoint(Punkt(6))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.Fine, False)
 
         ' Heraklith
         poly = New Poly2
@@ -168,7 +168,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(4))
             .AddPoint(Punkt(8))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(6).AecMaterial, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Coarse, False)
 
         ' Fensterstein Äußeres Blatt
         poly = New Poly2
@@ -178,7 +178,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(16))
             .AddPoint(Punkt(15))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(6).AecMaterial, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(6).AecMaterial, False, eMeshDensity.Medium, False)
 
         ' Deckenkonsole
         poly = New Poly2
@@ -189,7 +189,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(17))
         End With
         ' Only the console area passes True as the last argument.
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(7).AecMaterial, False, eMeshDensity.middle, True)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(7).AecMaterial, False, eMeshDensity.Medium, True)
 
         ' Mörtel strengen Kanten unten
         poly = New Poly2
@@ -201,7 +201,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(12))
             .AddPoint(Punkt(10))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Medium, False)
 
         ' Mörtel geschwungene Kanten
         poly = New Poly2
@@ -213,7 +213,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(22))
             .AddPoint(Punkt(23))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(3).AecMaterial, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Fine, False)
 
         ' Mörtel geschwungene Kanten
         poly = New Poly2
@@ -223,7 +223,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(35))
             .AddPoint(Punkt(31))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(3).AecMaterial, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(3).AecMaterial, False, eMeshDensity.Fine, False)
 
         ' Innerer Fassadenputz
         poly = New Poly2
@@ -233,7 +233,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(35))
             .AddPoint(Punkt(34))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Medium, False)
 
         ' Kalkzementputz
         poly = New Poly2
@@ -243,7 +243,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(34))
             .AddPoint(Punkt(33))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.Medium, False)
 
         ' Fensterstein inneres Blatt
         poly = New Poly2
@@ -253,7 +253,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(27))
             .AddPoint(Punkt(26))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Coarse, False)
 
         ' Vorsatzschale horizontal
         poly = New Poly2
@@ -263,7 +263,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(28))
             .AddPoint(Punkt(26))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.Medium, False)
 
         ' Vorsatzschale rechts
         poly = New Poly2
@@ -273,7 +273,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(28))
             .AddPoint(Punkt(29))
         End With
-        PsiThermView.CreateHeatArea(poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.Medium, False)
 
 
         ' Äußere Randbedingungen                           (Begrenzung oder Loch)
@@ -290,7 +290,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(32))
             .AddPoint(Punkt(4))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.outside, poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.HeatSurface, poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -300,7 +300,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(18))
             .AddPoint(Punkt(24))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -308,7 +308,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(24))
             .AddPoint(Punkt(29))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -316,7 +316,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(1))
             .AddPoint(Punkt(22))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' Innere Randbedingungen                            (Begrenzung oder Loch)
         poly = New Poly2
@@ -324,7 +324,7 @@ Partial Public Class Form_Waermebruecke_bauen
             .AddPoint(Punkt(1))
             .AddPoint(Punkt(5))
         End With
-        PsiThermView.CreateHeatBoundary(BoundaryType.inside, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        PsiThermView.CreateHeatBoundary(BoundaryType.PsiTempAdapter, poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' U-Wert Messungen hinzufügen
         Dim U_Punkt1 As Vector2 = Punkt(40)
@@ -340,9 +340,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Selects on the item data of the chosen entry, not on its position. Any other value
             ' leaves the calculation type as the view was created.
             Case 0, 1
-                PsiThermView.CalculationType = eCalculationType.psiValue
+                PsiThermView.CalculationType = eCalculationType.fTemp_Raumkondition
             Case 2 ' fTemp BIP / Lambda
-                PsiThermView.CalculationType = eCalculationType.fRSI
+                PsiThermView.CalculationType = eCalculationType.fTemp_BIP_Lambda
         End Select
 
         ' Bemaßungen

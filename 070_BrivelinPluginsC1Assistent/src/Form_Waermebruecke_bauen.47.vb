@@ -209,7 +209,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld21.AddPoint(Punkt(27))
             Call Feld21.AddPoint(Punkt(28))
             Dim AecMaterial As IAECMaterial = Auswahl_Material(0).AecMaterial
-            Call Psi.CreateHeatArea(Feld21, AecMaterial, True, eMeshDensity.veryTenuous, False)
+            Call Psi.CreateHeatArea(Feld21, AecMaterial, True, eMeshDensity.ExtraFine, False)
 
             Dim Feld1 As New Poly2()
             Call Feld1.AddPoint(Punkt(1))
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld1.AddPoint(Punkt(6))
             Call Feld1.AddPoint(Punkt(5))
             Dim AecMaterial_2 As IAECMaterial = Auswahl_Material(1).AecMaterial
-            Call Psi.CreateHeatArea(Feld1, AecMaterial_2, False, eMeshDensity.middle, False)
+            Call Psi.CreateHeatArea(Feld1, AecMaterial_2, False, eMeshDensity.Normal, False)
             ' Putz
             Dim Feld2 As New Poly2()
             Call Feld2.AddPoint(Punkt(2))
@@ -225,7 +225,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld2.AddPoint(Punkt(7))
             Call Feld2.AddPoint(Punkt(6))
             Dim AecMaterial_3 As IAECMaterial = Auswahl_Material(2).AecMaterial
-            Call Psi.CreateHeatArea(Feld2, AecMaterial_3, False, eMeshDensity.tenuous, False)
+            Call Psi.CreateHeatArea(Feld2, AecMaterial_3, False, eMeshDensity.Fine, False)
             ' Mauerwerk
             Dim Feld3 As New Poly2()
             Call Feld3.AddPoint(Punkt(8))
@@ -233,7 +233,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld3.AddPoint(Punkt(13))
             Call Feld3.AddPoint(Punkt(12))
             Dim AecMaterial_4 As IAECMaterial = Auswahl_Material(3).AecMaterial
-            Call Psi.CreateHeatArea(Feld3, AecMaterial_4, False, eMeshDensity.middle, False)
+            Call Psi.CreateHeatArea(Feld3, AecMaterial_4, False, eMeshDensity.Normal, False)
 
             Dim Feld17 As New Poly2()
             Call Feld17.AddPoint(Punkt(10))
@@ -241,7 +241,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld17.AddPoint(Punkt(20))
             Call Feld17.AddPoint(Punkt(16))
             Dim AecMaterial_5 As IAECMaterial = Auswahl_Material(5).AecMaterial
-            Call Psi.CreateHeatArea(Feld17, AecMaterial_5, False, eMeshDensity.tenuous, False)
+            Call Psi.CreateHeatArea(Feld17, AecMaterial_5, False, eMeshDensity.Fine, False)
 
             Dim Feld18 As New Poly2()
             Call Feld18.AddPoint(Punkt(16))
@@ -249,7 +249,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld18.AddPoint(Punkt(19))
             Call Feld18.AddPoint(Punkt(18))
             Dim AecMaterial_6 As IAECMaterial = Auswahl_Material(6).AecMaterial
-            Call Psi.CreateHeatArea(Feld18, AecMaterial_6, False, eMeshDensity.middle, False)
+            Call Psi.CreateHeatArea(Feld18, AecMaterial_6, False, eMeshDensity.Normal, False)
 
             Dim Feld19 As New Poly2()
             Call Feld19.AddPoint(Punkt(3))
@@ -257,7 +257,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld19.AddPoint(Punkt(14))
             Call Feld19.AddPoint(Punkt(13))
             Dim AecMaterial_7 As IAECMaterial = Auswahl_Material(2).AecMaterial
-            Call Psi.CreateHeatArea(Feld19, AecMaterial_7, False, eMeshDensity.tenuous, False)
+            Call Psi.CreateHeatArea(Feld19, AecMaterial_7, False, eMeshDensity.Fine, False)
             ' Mauerwerk
             Dim Feld20 As New Poly2()
             Call Feld20.AddPoint(Punkt(9))
@@ -265,7 +265,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld20.AddPoint(Punkt(15))
             Call Feld20.AddPoint(Punkt(14))
             Dim AecMaterial_8 As IAECMaterial = Auswahl_Material(4).AecMaterial
-            Call Psi.CreateHeatArea(Feld20, AecMaterial_8, False, eMeshDensity.middle, False)
+            Call Psi.CreateHeatArea(Feld20, AecMaterial_8, False, eMeshDensity.Normal, False)
             ' Daemmung
             Dim Feld22 As New Poly2()
             Call Feld22.AddPoint(Punkt(21))
@@ -275,13 +275,13 @@ Partial Public Class Form_Waermebruecke_bauen
             Call Feld22.AddPoint(Punkt(31))
             Call Feld22.AddPoint(Punkt(32))
             Dim AecMaterial_9 As IAECMaterial = Auswahl_Material(4).AecMaterial
-            Call Psi.CreateHeatArea(Feld22, AecMaterial_9, False, eMeshDensity.middle, False)
+            Call Psi.CreateHeatArea(Feld22, AecMaterial_9, False, eMeshDensity.Normal, False)
             ' Daemmung
             Dim Punktfeld1 As New Poly2()
             Call Punktfeld1.AddPoint(Punkt(8))
             Call Punktfeld1.AddPoint(Punkt(12))
             ' This boundary covers the outer wall face, from Punkt(8) to the corner Punkt(12).
-            Call Psi.CreateHeatBoundary(BoundaryType.earth, Punktfeld1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Call Psi.CreateHeatBoundary(BoundaryType.Ground, Punktfeld1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' Erdreich
             Dim Punktfeld2 As New Poly2()
             Call Punktfeld2.AddPoint(Punkt(12))
@@ -295,19 +295,19 @@ Partial Public Class Form_Waermebruecke_bauen
                 Call Punktfeld2.AddPoint(Punkt(38))
             End If
             Call Punktfeld2.AddPoint(Punkt(21))
-            Call Psi.CreateHeatBoundary(BoundaryType.earth, Punktfeld2, RB_Unbeheizt_1_Farbe, RB_Unbeheizt_1_Text, RB_Unbeheizt_1_Psi_Temp, RB_Unbeheizt_1_Psi_Rs, RB_Unbeheizt_1_f_Temp, RB_Unbeheizt_1_f_Rs)
+            Call Psi.CreateHeatBoundary(BoundaryType.Ground, Punktfeld2, RB_Unbeheizt_1_Farbe, RB_Unbeheizt_1_Text, RB_Unbeheizt_1_Psi_Temp, RB_Unbeheizt_1_Psi_Rs, RB_Unbeheizt_1_f_Temp, RB_Unbeheizt_1_f_Rs)
 
             Dim Punktfeld3 As New Poly2()
             Call Punktfeld3.AddPoint(Punkt(11))
             Call Punktfeld3.AddPoint(Punkt(1))
             ' Punktfeld3 covers the floor surface and Punktfeld4 the inner wall face; the two meet
             ' at the origin Punkt(1).
-            Call Psi.CreateHeatBoundary(BoundaryType.inside, Punktfeld3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Call Psi.CreateHeatBoundary(BoundaryType.Temp, Punktfeld3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Punktfeld4 As New Poly2()
             Call Punktfeld4.AddPoint(Punkt(1))
             Call Punktfeld4.AddPoint(Punkt(5))
-            Call Psi.CreateHeatBoundary(BoundaryType.inside, Punktfeld4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Call Psi.CreateHeatBoundary(BoundaryType.Temp, Punktfeld4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Start As Vector2 = Punkt(42)
             Dim Ende As Vector2 = Punkt(43)
@@ -324,9 +324,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' CalculationType as the view was created.
             Select Case Berechnungsart
                 Case 0, 1
-                    Psi.CalculationType = eCalculationType.psiValue
+                    Psi.CalculationType = eCalculationType.Linear
                 Case 2
-                    Psi.CalculationType = eCalculationType.fRSI
+                    Psi.CalculationType = eCalculationType.Quadratic
 
             End Select
 

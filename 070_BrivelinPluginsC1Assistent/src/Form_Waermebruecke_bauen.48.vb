@@ -185,7 +185,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Auswahl_Material needs indices 0 to 10 here. Only the area built from index 0 passes
             ' True.
             Dim Heizfl_Material_Wert As IAECMaterial = Auswahl_Material(0).AecMaterial
-            NeuesDetail.CreateHeatArea(Heizfl_Material, Heizfl_Material_Wert, True, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Heizfl_Material, Heizfl_Material_Wert, True, eMeshDensity.Alles, False)
 
             'Wärmeflächen für Materialien
             'Außenputz
@@ -195,7 +195,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialfl_Putz.AddPoint(Punkt(6))
             Materialfl_Putz.AddPoint(Punkt(5))
             Dim Materialfl_Putz_Wert As IAECMaterial = Auswahl_Material(1).AecMaterial
-            NeuesDetail.CreateHeatArea(Materialfl_Putz, Materialfl_Putz_Wert, False, eMeshDensity.gross, False)
+            NeuesDetail.CreateHeatArea(Materialfl_Putz, Materialfl_Putz_Wert, False, eMeshDensity.Grosse, False)
             'Mauerwerk
             Dim Materialfl_Mauerwerk As New Geo2D.Poly2
             Materialfl_Mauerwerk.AddPoint(Punkt(2))
@@ -205,7 +205,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Index 2 is also used for the strip between Punkt(3) and Punkt(9). Indices 4, 5, 7
             ' and 9 likewise each feed two areas, so one selector change affects both.
             Dim Materialfl_Mauerwerk_Wert As IAECMaterial = Auswahl_Material(2).AecMaterial
-            NeuesDetail.CreateHeatArea(Materialfl_Mauerwerk, Materialfl_Mauerwerk_Wert, False, eMeshDensity.tenuous, False)
+            NeuesDetail.CreateHeatArea(Materialfl_Mauerwerk, Materialfl_Mauerwerk_Wert, False, eMeshDensity.Kleine, False)
             'Innenputz
             Dim Materialfl_Putz_2 As New Geo2D.Poly2
             Materialfl_Putz_2.AddPoint(Punkt(8))
@@ -213,7 +213,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialfl_Putz_2.AddPoint(Punkt(13))
             Materialfl_Putz_2.AddPoint(Punkt(12))
             Dim Materialfl_Putz_2_Wert As IAECMaterial = Auswahl_Material(3).AecMaterial
-            NeuesDetail.CreateHeatArea(Materialfl_Putz_2, Materialfl_Putz_2_Wert, False, eMeshDensity.gross, False)
+            NeuesDetail.CreateHeatArea(Materialfl_Putz_2, Materialfl_Putz_2_Wert, False, eMeshDensity.Grosse, False)
 
             'Wärmeflächen für Warmwasseranlage
             'Estrich Litzen
@@ -223,7 +223,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Warmwasserlitze_Estrich.AddPoint(Punkt(20))
             Warmwasserlitze_Estrich.AddPoint(Punkt(16))
             Dim Warmwasserlitze_Estrich_Wert As IAECMaterial = Auswahl_Material(6).AecMaterial
-            NeuesDetail.CreateHeatArea(Warmwasserlitze_Estrich, Warmwasserlitze_Estrich_Wert, False, eMeshDensity.tenuous, False)
+            NeuesDetail.CreateHeatArea(Warmwasserlitze_Estrich, Warmwasserlitze_Estrich_Wert, False, eMeshDensity.Kleine, False)
             'Litzendämmung
             Dim Warmwasserlitze_Daemmung As New Geo2D.Poly2
             Warmwasserlitze_Daemmung.AddPoint(Punkt(16))
@@ -231,7 +231,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Warmwasserlitze_Daemmung.AddPoint(Punkt(19))
             Warmwasserlitze_Daemmung.AddPoint(Punkt(18))
             Dim Warmwasserlitze_Daemmung_Wert As IAECMaterial = Auswahl_Material(9).AecMaterial
-            NeuesDetail.CreateHeatArea(Warmwasserlitze_Daemmung, Warmwasserlitze_Daemmung_Wert, False, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Warmwasserlitze_Daemmung, Warmwasserlitze_Daemmung_Wert, False, eMeshDensity.Mittel, False)
             'Litzenstein
             Dim Warmwasserlitze_Stein As New Geo2D.Poly2
             Warmwasserlitze_Stein.AddPoint(Punkt(3))
@@ -239,7 +239,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Warmwasserlitze_Stein.AddPoint(Punkt(14))
             Warmwasserlitze_Stein.AddPoint(Punkt(13))
             Dim Warmwasserlitze_Stein_Wert As IAECMaterial = Auswahl_Material(2).AecMaterial
-            NeuesDetail.CreateHeatArea(Warmwasserlitze_Stein, Warmwasserlitze_Stein_Wert, False, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Warmwasserlitze_Stein, Warmwasserlitze_Stein_Wert, False, eMeshDensity.Mittel, False)
             'Litzenestrich
             Dim Warmwasserlitze_Estrich_2 As New Geo2D.Poly2
             Warmwasserlitze_Estrich_2.AddPoint(Punkt(9))
@@ -247,7 +247,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Warmwasserlitze_Estrich_2.AddPoint(Punkt(15))
             Warmwasserlitze_Estrich_2.AddPoint(Punkt(14))
             Dim Warmwasserlitze_Estrich_2_Wert As IAECMaterial = Auswahl_Material(4).AecMaterial
-            NeuesDetail.CreateHeatArea(Warmwasserlitze_Estrich_2, Warmwasserlitze_Estrich_2_Wert, False, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Warmwasserlitze_Estrich_2, Warmwasserlitze_Estrich_2_Wert, False, eMeshDensity.Mittel, False)
 
             'Wärmeflächen für Heizkreis
             'Estrich bis Trennwand
@@ -258,7 +258,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heizfl_Estrich.AddPoint(Punkt(24))
             Heizfl_Estrich.AddPoint(Punkt(23))
             Dim Heizfl_Estrich_Wert As IAECMaterial = Auswahl_Material(4).AecMaterial
-            NeuesDetail.CreateHeatArea(Heizfl_Estrich, Heizfl_Estrich_Wert, False, eMeshDensity.tenuous, False)
+            NeuesDetail.CreateHeatArea(Heizfl_Estrich, Heizfl_Estrich_Wert, False, eMeshDensity.Kleine, False)
             'Schallschutzdämmung
             Dim Heizfl_Schallschutz As New Geo2D.Poly2
             Heizfl_Schallschutz.AddPoint(Punkt(30))
@@ -266,7 +266,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heizfl_Schallschutz.AddPoint(Punkt(34))
             Heizfl_Schallschutz.AddPoint(Punkt(33))
             Dim Heizfl_Schallschutz_Wert As IAECMaterial = Auswahl_Material(9).AecMaterial
-            NeuesDetail.CreateHeatArea(Heizfl_Schallschutz, Heizfl_Schallschutz_Wert, False, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Heizfl_Schallschutz, Heizfl_Schallschutz_Wert, False, eMeshDensity.Mittel, False)
             'Glattstrich
             Dim Heizfl_Glattstrich As New Geo2D.Poly2
             Heizfl_Glattstrich.AddPoint(Punkt(31))
@@ -274,7 +274,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heizfl_Glattstrich.AddPoint(Punkt(35))
             Heizfl_Glattstrich.AddPoint(Punkt(34))
             Dim Heizfl_Glattstrich_Wert As IAECMaterial = Auswahl_Material(5).AecMaterial
-            NeuesDetail.CreateHeatArea(Heizfl_Glattstrich, Heizfl_Glattstrich_Wert, False, eMeshDensity.gross, False)
+            NeuesDetail.CreateHeatArea(Heizfl_Glattstrich, Heizfl_Glattstrich_Wert, False, eMeshDensity.Grosse, False)
             'Glattstrich_2
             Dim Heizfl_Glattstrich_2 As New Geo2D.Poly2
             Heizfl_Glattstrich_2.AddPoint(Punkt(35))
@@ -282,7 +282,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heizfl_Glattstrich_2.AddPoint(Punkt(37))
             Heizfl_Glattstrich_2.AddPoint(Punkt(24))
             Dim Heizfl_Glattstrich_2_Wert As IAECMaterial = Auswahl_Material(5).AecMaterial
-            NeuesDetail.CreateHeatArea(Heizfl_Glattstrich_2, Heizfl_Glattstrich_2_Wert, False, eMeshDensity.gross, False)
+            NeuesDetail.CreateHeatArea(Heizfl_Glattstrich_2, Heizfl_Glattstrich_2_Wert, False, eMeshDensity.Grosse, False)
 
             'Wärmeflächen für Abdichtung und Bodenbelag
             'Boden
@@ -292,7 +292,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialfl_Boden.AddPoint(Punkt(41))
             Materialfl_Boden.AddPoint(Punkt(40))
             Dim Materialfl_Boden_Wert As IAECMaterial = Auswahl_Material(7).AecMaterial
-            NeuesDetail.CreateHeatArea(Materialfl_Boden, Materialfl_Boden_Wert, False, eMeshDensity.gross, False)
+            NeuesDetail.CreateHeatArea(Materialfl_Boden, Materialfl_Boden_Wert, False, eMeshDensity.Grosse, False)
             'Abdichtung
             Dim Materialfl_Abdichtung As New Geo2D.Poly2
             Materialfl_Abdichtung.AddPoint(Punkt(32))
@@ -300,7 +300,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialfl_Abdichtung.AddPoint(Punkt(42))
             Materialfl_Abdichtung.AddPoint(Punkt(38))
             Dim Materialfl_Abdichtung_Wert As IAECMaterial = Auswahl_Material(7).AecMaterial
-            NeuesDetail.CreateHeatArea(Materialfl_Abdichtung, Materialfl_Abdichtung_Wert, False, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Materialfl_Abdichtung, Materialfl_Abdichtung_Wert, False, eMeshDensity.Mittel, False)
             'Bodenbelag
             Dim Materialfl_Bodenbelag As New Geo2D.Poly2
             Materialfl_Bodenbelag.AddPoint(Punkt(41))
@@ -308,7 +308,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialfl_Bodenbelag.AddPoint(Punkt(42))
             Materialfl_Bodenbelag.AddPoint(Punkt(43))
             Dim Materialfl_Bodenbelag_Wert As IAECMaterial = Auswahl_Material(8).AecMaterial
-            NeuesDetail.CreateHeatArea(Materialfl_Bodenbelag, Materialfl_Bodenbelag_Wert, False, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Materialfl_Bodenbelag, Materialfl_Bodenbelag_Wert, False, eMeshDensity.Mittel, False)
 
             'Dämmung
             Dim Materialfl_Daemmung As New Geo2D.Poly2
@@ -318,7 +318,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Materialfl_Daemmung.AddPoint(Punkt(17))
             Materialfl_Daemmung.AddPoint(Punkt(30))
             Dim Materialfl_Daemmung_Wert As IAECMaterial = Auswahl_Material(10).AecMaterial
-            NeuesDetail.CreateHeatArea(Materialfl_Daemmung, Materialfl_Daemmung_Wert, False, eMeshDensity.middle, False)
+            NeuesDetail.CreateHeatArea(Materialfl_Daemmung, Materialfl_Daemmung_Wert, False, eMeshDensity.Mittel, False)
 
 #End Region
 
@@ -328,12 +328,12 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim rb_linie_1 As New Geo2D.Poly2
             rb_linie_1.AddPoint(Punkt(8))
             rb_linie_1.AddPoint(Punkt(29))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.outside, rb_linie_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.AussenRaumtemperatur, rb_linie_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim rb_linie_2 As New Geo2D.Poly2
             rb_linie_2.AddPoint(Punkt(29))
             rb_linie_2.AddPoint(Punkt(25))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.outside, rb_linie_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.AussenRaumtemperatur, rb_linie_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim rb_linie_3 As New Geo2D.Poly2
             rb_linie_3.AddPoint(Punkt(37))
@@ -341,19 +341,19 @@ Partial Public Class Form_Waermebruecke_bauen
             ' rb_linie_3 ends at Punkt(40), where rb_linie_4 starts, so the inner boundary runs
             ' without a gap.
             rb_linie_3.AddPoint(Punkt(40))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.inside, rb_linie_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.InnenRaumtemperatur, rb_linie_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim rb_linie_4 As New Geo2D.Poly2
             rb_linie_4.AddPoint(Punkt(40))
             rb_linie_4.AddPoint(Punkt(43))
-            NeuesDetail.CreateHeatBoundary(BoundaryType.inside, rb_linie_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.InnenRaumtemperatur, rb_linie_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim rb_linie_5 As New Geo2D.Poly2
             rb_linie_5.AddPoint(Punkt(11))
             rb_linie_5.AddPoint(Punkt(1))
             rb_linie_5.AddPoint(Punkt(5))
             ' This line reuses the Innen_2 values of rb_linie_4 rather than having its own set.
-            NeuesDetail.CreateHeatBoundary(BoundaryType.inside, rb_linie_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            NeuesDetail.CreateHeatBoundary(BoundaryType.InnenRaumtemperatur, rb_linie_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Uwert-Abschnitte
             Dim uVonPunkt_1 As Vector2 = Punkt(52)
@@ -368,9 +368,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechungsart
                 ' Any other index leaves CalculationType as the new view had it.
                 Case 0, 1
-                    NeuesDetail.CalculationType = eCalculationType.psiValue
+                    NeuesDetail.CalculationType = eCalculationType.UWert
                 Case Is = 2
-                    NeuesDetail.CalculationType = eCalculationType.fRSI
+                    NeuesDetail.CalculationType = eCalculationType.PsiWert_FRsi
             End Select
 
             'Masskette einfügen

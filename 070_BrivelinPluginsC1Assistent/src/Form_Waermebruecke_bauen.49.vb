@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             Dim Material_Aussen1 As IAECMaterial = Auswahl_Material(0).AecMaterial
             ' This is the only area built with True and high mesh density.
-            MyView.CreateHeatArea(Fläche_Aussen1, Material_Aussen1, True, eMeshDensity.tenuous, False)
+            MyView.CreateHeatArea(Fläche_Aussen1, Material_Aussen1, True, eMeshDensity.High, False)
 
             Dim Fläche_Luft1 As New Poly2 : With Fläche_Luft1
                 .AddPoint(Punkt(1)) '1
@@ -152,7 +152,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(5)) '5
             End With
             Dim Material_Luft1 As IAECMaterial = Auswahl_Material(1).AecMaterial
-            MyView.CreateHeatArea(Fläche_Luft1, Material_Luft1, False, eMeshDensity.veryTenuous, False)
+            MyView.CreateHeatArea(Fläche_Luft1, Material_Luft1, False, eMeshDensity.Zero, False)
 
             Dim Fläche_Luft2 As New Poly2 : With Fläche_Luft2
                 .AddPoint(Punkt(2)) '2
@@ -161,7 +161,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(6)) '6
             End With
             Dim Material_Luft2 As IAECMaterial = Auswahl_Material(2).AecMaterial
-            MyView.CreateHeatArea(Fläche_Luft2, Material_Luft2, False, eMeshDensity.gross, False)
+            MyView.CreateHeatArea(Fläche_Luft2, Material_Luft2, False, eMeshDensity.Low, False)
 
             Dim Füllung1 As New Poly2 : With Füllung1
                 .AddPoint(Punkt(8)) '8
@@ -170,7 +170,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(32)) '32
             End With
             Dim Material_Füllung1 As IAECMaterial = Auswahl_Material(3).AecMaterial
-            MyView.CreateHeatArea(Füllung1, Material_Füllung1, False, eMeshDensity.veryTenuous, False)
+            MyView.CreateHeatArea(Füllung1, Material_Füllung1, False, eMeshDensity.Zero, False)
 
             Dim Fläche_innen1 As New Poly2 : With Fläche_innen1
                 .AddPoint(Punkt(23)) '23
@@ -182,7 +182,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(24)) '24
             End With
             Dim Material_innen1 As IAECMaterial = Auswahl_Material(5).AecMaterial
-            MyView.CreateHeatArea(Fläche_innen1, Material_innen1, False, eMeshDensity.gross, False)
+            MyView.CreateHeatArea(Fläche_innen1, Material_innen1, False, eMeshDensity.Low, False)
 
             Dim Decke_innen1 As New Poly2 : With Decke_innen1
                 .AddPoint(Punkt(19)) '19
@@ -191,7 +191,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(21)) '21
             End With
             Dim Material_Decke_innen As IAECMaterial = Auswahl_Material(6).AecMaterial
-            MyView.CreateHeatArea(Decke_innen1, Material_Decke_innen, False, eMeshDensity.veryTenuous, False)
+            MyView.CreateHeatArea(Decke_innen1, Material_Decke_innen, False, eMeshDensity.Zero, False)
 
             Dim Wand_innen1 As New Poly2 : With Wand_innen1
                 .AddPoint(Punkt(9)) '9
@@ -201,7 +201,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             ' Selector 4 drives four areas, so they always get the same material.
             Dim Material_Wand_innen As IAECMaterial = Auswahl_Material(4).AecMaterial
-            MyView.CreateHeatArea(Wand_innen1, Material_Wand_innen, False, eMeshDensity.veryTenuous, False)
+            MyView.CreateHeatArea(Wand_innen1, Material_Wand_innen, False, eMeshDensity.Zero, False)
 
             Dim oberer_Bereich_innen1 As New Poly2 : With oberer_Bereich_innen1
                 .AddPoint(Punkt(20)) '20
@@ -213,7 +213,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(18)) '18
             End With
             Dim Material_oberer_Bereich_innen1 As IAECMaterial = Auswahl_Material(4).AecMaterial
-            MyView.CreateHeatArea(oberer_Bereich_innen1, Material_oberer_Bereich_innen1, False, eMeshDensity.veryTenuous, False)
+            MyView.CreateHeatArea(oberer_Bereich_innen1, Material_oberer_Bereich_innen1, False, eMeshDensity.Zero, False)
 
             Dim unterer_Bereich_innen1 As New Poly2 : With unterer_Bereich_innen1
                 .AddPoint(Punkt(24)) '24
@@ -224,7 +224,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(39)) '39
             End With
             Dim Material_unterer_Bereich_innen1 As IAECMaterial = Auswahl_Material(4).AecMaterial
-            MyView.CreateHeatArea(unterer_Bereich_innen1, Material_unterer_Bereich_innen1, False, eMeshDensity.gross, False)
+            MyView.CreateHeatArea(unterer_Bereich_innen1, Material_unterer_Bereich_innen1, False, eMeshDensity.Low, False)
 
             Dim oberer_Bereich_1 As New Poly2 : With oberer_Bereich_1
                 .AddPoint(Punkt(38)) '38
@@ -234,7 +234,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(42)) '42
             End With
             Dim Material_oberer_Bereich_1 As IAECMaterial = Auswahl_Material(4).AecMaterial
-            MyView.CreateHeatArea(oberer_Bereich_1, Material_oberer_Bereich_1, False, eMeshDensity.gross, False)
+            MyView.CreateHeatArea(oberer_Bereich_1, Material_oberer_Bereich_1, False, eMeshDensity.Low, False)
 
             Dim Füllung2 As New Poly2 : With Füllung2
                 .AddPoint(Punkt(3)) '3
@@ -244,7 +244,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             ' This uses the same selector as Fläche_Luft2, so both areas share one material.
             Dim Material_Füllung2 As IAECMaterial = Auswahl_Material(2).AecMaterial
-            MyView.CreateHeatArea(Füllung2, Material_Füllung2, False, eMeshDensity.gross, False)
+            MyView.CreateHeatArea(Füllung2, Material_Füllung2, False, eMeshDensity.Low, False)
 
             Dim Fläche_Rahmen_Innen_Rs As New Poly2 : With Fläche_Rahmen_Innen_Rs
                 .AddPoint(Punkt(8)) '8
@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
             End With
             ' The boundary runs along the outer edge of Fläche_Aussen1 through 8, 32, 31, 34 and
             ' 33.
-            MyView.CreateHeatBoundary(BoundaryType.outside, Fläche_Rahmen_Innen_Rs, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            MyView.CreateHeatBoundary(BoundaryType.BC_DiffusionRs, Fläche_Rahmen_Innen_Rs, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 
             Dim Fläche_Rahmen_Unbeheizt_1 As New Poly2 : With Fläche_Rahmen_Unbeheizt_1
@@ -264,7 +264,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(40)) '40
                 .AddPoint(Punkt(39)) '39
             End With
-            MyView.CreateHeatBoundary(BoundaryType.free, Fläche_Rahmen_Unbeheizt_1, RB_Unbeheizt_1_Farbe, RB_Unbeheizt_1_Text, RB_Unbeheizt_1_Psi_Temp, RB_Unbeheizt_1_Psi_Rs, RB_Unbeheizt_1_f_Temp, RB_Unbeheizt_1_f_Rs)
+            MyView.CreateHeatBoundary(BoundaryType.BC_DiffusionRs, Fläche_Rahmen_Unbeheizt_1, RB_Unbeheizt_1_Farbe, RB_Unbeheizt_1_Text, RB_Unbeheizt_1_Psi_Temp, RB_Unbeheizt_1_Psi_Rs, RB_Unbeheizt_1_f_Temp, RB_Unbeheizt_1_f_Rs)
 
 
             ' Seite_1 is the horizontal room-side edge from x = i back to the junction. Seite_2
@@ -273,13 +273,13 @@ Partial Public Class Form_Waermebruecke_bauen
                 .AddPoint(Punkt(23)) '23
                 .AddPoint(Punkt(1)) '1
             End With
-            MyView.CreateHeatBoundary(BoundaryType.inside, Seite_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            MyView.CreateHeatBoundary(BoundaryType.BC_Temperature, Seite_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Seite_2 As New Poly2 : With Seite_2
                 .AddPoint(Punkt(1)) '1
                 .AddPoint(Punkt(5)) '5
             End With
-            MyView.CreateHeatBoundary(BoundaryType.inside, Seite_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            MyView.CreateHeatBoundary(BoundaryType.BC_Temperature, Seite_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' The wall section crosses the wall at half the model height. The ceiling section
             ' crosses the ceiling at half of i.
@@ -288,9 +288,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other value leaves the view's calculation type as it was created.
             Select Case Berechungsart
                 Case 0, 1
-                    MyView.CalculationType = PsiTherm.eCalculationType.psiValue
+                    MyView.CalculationType = PsiTherm.eCalculationType.ctLinear
                 Case 2
-                    MyView.CalculationType = PsiTherm.eCalculationType.fRSI
+                    MyView.CalculationType = PsiTherm.eCalculationType.ctLinearCondensation
             End Select
 
             ' The first chain runs up the outer face from point 8 to the top height. The second

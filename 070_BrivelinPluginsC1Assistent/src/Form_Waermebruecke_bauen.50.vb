@@ -174,7 +174,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_c.AddPoint(Punkt(7))
             Bereich_c.AddPoint(Punkt(6))
             Dim material_c As IAECMaterial = Auswahl_Material(2).AecMaterial
-            Detail.CreateHeatArea(Bereich_c, material_c, False, eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_c, material_c, False, eMeshDensity.Rough)
 
             'Erzeugt Putzschicht
             Dim Bereich_d As New Poly2()
@@ -195,7 +195,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_e.AddPoint(Punkt(16))
             Bereich_e.AddPoint(Punkt(24))
             Dim material_e As IAECMaterial = Auswahl_Material(6).AecMaterial
-            Detail.CreateHeatArea(Bereich_e, material_e, False, eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_e, material_e, False, eMeshDensity.Rough)
 
             'Erzeugt die horziontale schraege Putzschicht aussen
             Dim Bereich_f As New Poly2()
@@ -234,7 +234,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_i.AddPoint(Punkt(27))
             Bereich_i.AddPoint(Punkt(33))
             Dim material_i As IAECMaterial = Auswahl_Material(4).AecMaterial
-            Detail.CreateHeatArea(Bereich_i, material_i, False, eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_i, material_i, False, eMeshDensity.Rough)
 
             'Erzeuge die Betonschraege
             Dim Bereich_j As New Poly2()
@@ -243,7 +243,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_j.AddPoint(Punkt(30))
             Bereich_j.AddPoint(Punkt(31))
             Dim material_j As IAECMaterial = Auswahl_Material(2).AecMaterial
-            Detail.CreateHeatArea(Bereich_j, material_j, False, eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_j, material_j, False, eMeshDensity.Rough)
 
             'Erzeuge die Folie über der Holzdecke
             Dim Bereich_k As New Poly2()
@@ -279,7 +279,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_n.AddPoint(Punkt(44))
             Bereich_n.AddPoint(Punkt(42))
             Dim material_n As IAECMaterial = Auswahl_Material(7).AecMaterial
-            Detail.CreateHeatArea(Bereich_n, material_n, False, eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_n, material_n, False, eMeshDensity.Rough)
 
             'Erzeuge den unteren Teil des Terassenbelags
             Dim Bereich_o As New Poly2()
@@ -288,7 +288,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_o.AddPoint(Punkt(44))
             Bereich_o.AddPoint(Punkt(47))
             Dim material_o As IAECMaterial = Auswahl_Material(8).AecMaterial
-            Detail.CreateHeatArea(Bereich_o, material_o, False, eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_o, material_o, False, eMeshDensity.Rough)
 
             'Erzeuge Bodenmaterial unter Folie
             Dim Bereich_p As New Poly2()
@@ -308,7 +308,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_q.AddPoint(Punkt(19))
             Bereich_q.AddPoint(Punkt(21))
             Dim material_q As IAECMaterial = Auswahl_Material(10).AecMaterial
-            Detail.CreateHeatArea(Bereich_q, material_q, False, eMeshDensity.gross)
+            Detail.CreateHeatArea(Bereich_q, material_q, False, eMeshDensity.Rough)
 
             'Erstelle äußere Randbedingungen
             Dim Bereich_a1 As New Poly2()
@@ -318,31 +318,31 @@ Partial Public Class Form_Waermebruecke_bauen
             Bereich_a1.AddPoint(Punkt(34))
             ' The outer boundary is split at Punkt(34) so each part carries its own settings; both
             ' parts share that endpoint.
-            Detail.CreateHeatBoundary(BoundaryType.outside, Bereich_a1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.RealBoundary, Bereich_a1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Bereich_a2 As New Poly2()
             Bereich_a2.AddPoint(Punkt(34))
             Bereich_a2.AddPoint(Punkt(27))
-            Detail.CreateHeatBoundary(BoundaryType.outside, Bereich_a2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.RealBoundary, Bereich_a2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'Erstelle innere Randbedingungen
             Dim Bereich_i1 As New Poly2()
             Bereich_i1.AddPoint(Punkt(41))
             Bereich_i1.AddPoint(Punkt(40))
             Bereich_i1.AddPoint(Punkt(45))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_i1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.InsideBoundary, Bereich_i1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Dim Bereich_i2 As New Poly2()
             Bereich_i2.AddPoint(Punkt(45))
             Bereich_i2.AddPoint(Punkt(47))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_i2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.InsideBoundary, Bereich_i2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Bereich_i3 As New Poly2()
             Bereich_i3.AddPoint(Punkt(23))
             Bereich_i3.AddPoint(Punkt(1))
             Bereich_i3.AddPoint(Punkt(5))
             ' This third inner boundary reuses the settings of the second inner boundary.
-            Detail.CreateHeatBoundary(BoundaryType.inside, Bereich_i3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.InsideBoundary, Bereich_i3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Erzeuge U-Wert Schnitte
             Dim Bereich_u1_p1 As Vector2 = Punkt(50)
@@ -357,9 +357,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' detail's calculation type unchanged.
             Select Case berechn_art
                 Case 0, 1
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.psi_and_fValue
                 Case 2
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.allResults
             End Select
 
             'Erstelle Masskette oben

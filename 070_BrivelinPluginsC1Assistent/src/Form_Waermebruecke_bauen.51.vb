@@ -199,7 +199,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Putz_0_Poly.AddPoint(Punkt(7))
             Putz_0_Poly.AddPoint(Punkt(6))
             Dim Putz_0_Pointer = Auswahl_Material(1).AecMaterial
-            Thermoview.CreateHeatArea(Putz_0_Poly, Putz_0_Pointer, False, eMeshDensity.middle, False)
+            Thermoview.CreateHeatArea(Putz_0_Poly, Putz_0_Pointer, False, eMeshDensity.Standard, False)
 
             Dim Mauer_Poly As New Poly2()
             Mauer_Poly.AddPoint(Punkt(2))
@@ -209,7 +209,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Mauer_Poly.AddPoint(Punkt(8))
             Mauer_Poly.AddPoint(Punkt(7))
             Dim Mauer_1_Pointer = Auswahl_Material(2).AecMaterial
-            Thermoview.CreateHeatArea(Mauer_Poly, Mauer_1_Pointer, False, eMeshDensity.tenuous, False)
+            Thermoview.CreateHeatArea(Mauer_Poly, Mauer_1_Pointer, False, eMeshDensity.Fein, False)
 
             Dim Putz_Poly As New Poly2()
             Putz_Poly.AddPoint(Punkt(4))
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Putz_Poly.AddPoint(Punkt(9))
             Putz_Poly.AddPoint(Punkt(8))
             Dim Putz_Pointer = Auswahl_Material(3).AecMaterial
-            Thermoview.CreateHeatArea(Putz_Poly, Putz_Pointer, False, eMeshDensity.middle, False)
+            Thermoview.CreateHeatArea(Putz_Poly, Putz_Pointer, False, eMeshDensity.Standard, False)
 
             'Decke 
             '------------------------
@@ -231,7 +231,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Beton_Poly.AddPoint(Punkt(16))
             Beton_Poly.AddPoint(Punkt(15))
             Dim Beton_Pointer = Auswahl_Material(5).AecMaterial
-            Thermoview.CreateHeatArea(Beton_Poly, Beton_Pointer, False, eMeshDensity.tenuous, False)
+            Thermoview.CreateHeatArea(Beton_Poly, Beton_Pointer, False, eMeshDensity.Fein, False)
 
             Dim Daemmung_Poly As New Poly2()
             ' This area wraps around the upstand: up the outer masonry face to the top, across,
@@ -246,7 +246,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_Poly.AddPoint(Punkt(16))
             Daemmung_Poly.AddPoint(Punkt(15))
             Dim Daemmung_Pointer = Auswahl_Material(4).AecMaterial
-            Thermoview.CreateHeatArea(Daemmung_Poly, Daemmung_Pointer, False, eMeshDensity.middle, False)
+            Thermoview.CreateHeatArea(Daemmung_Poly, Daemmung_Pointer, False, eMeshDensity.Mittel, False)
 
             Dim HolzDaemmungsplatte_Poly As New Poly2()
             HolzDaemmungsplatte_Poly.AddPoint(Punkt(22))
@@ -254,14 +254,14 @@ Partial Public Class Form_Waermebruecke_bauen
             HolzDaemmungsplatte_Poly.AddPoint(Punkt(26))
             HolzDaemmungsplatte_Poly.AddPoint(Punkt(13))
             Dim HolzDaemmungsplatte_Pointer = Auswahl_Material(4).AecMaterial
-            Thermoview.CreateHeatArea(HolzDaemmungsplatte_Poly, HolzDaemmungsplatte_Pointer, False, eMeshDensity.middle, False)
+            Thermoview.CreateHeatArea(HolzDaemmungsplatte_Poly, HolzDaemmungsplatte_Pointer, False, eMeshDensity.Mittel, False)
 
             Dim Sparren_Poly As New Poly2()
             Sparren_Poly.AddPoint(Punkt(23))
             Sparren_Poly.AddPoint(Punkt(24))
             Sparren_Poly.AddPoint(Punkt(25))
             Dim Sparren_Poly_Pointer = Auswahl_Material(4).AecMaterial
-            Thermoview.CreateHeatArea(Sparren_Poly, Sparren_Poly_Pointer, False, eMeshDensity.middle, False)
+            Thermoview.CreateHeatArea(Sparren_Poly, Sparren_Poly_Pointer, False, eMeshDensity.Mittel, False)
 
             'Randbedingungen
             '----------------------------------------------
@@ -273,7 +273,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussenseite_Poly.AddPoint(Punkt(5))
             Aussenseite_Poly.AddPoint(Punkt(4))
             Aussenseite_Poly.AddPoint(Punkt(18))
-            Thermoview.CreateHeatBoundary(BoundaryType.outside,
+            Thermoview.CreateHeatBoundary(BoundaryType.Aussen_Rs025,
                                             Aussenseite_Poly,
                                             RB_Aussen_1_Farbe,
                                             RB_Aussen_1_Text,
@@ -291,7 +291,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussenseite_2_Poly.AddPoint(Punkt(24))
             Aussenseite_2_Poly.AddPoint(Punkt(25))
             Aussenseite_2_Poly.AddPoint(Punkt(26))
-            Thermoview.CreateHeatBoundary(BoundaryType.outside,
+            Thermoview.CreateHeatBoundary(BoundaryType.Aussen_Rs025,
                                                 Aussenseite_2_Poly,
                                                 RB_Aussen_1_Farbe,
                                                 RB_Aussen_1_Text,
@@ -305,7 +305,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Both are fixed to the Rsi013 type.
             Innenseite_Poly.AddPoint(Punkt(12))
             Innenseite_Poly.AddPoint(Punkt(1))
-            Thermoview.CreateHeatBoundary(BoundaryType.inside,
+            Thermoview.CreateHeatBoundary(BoundaryType.Innen_Rsi013,
                                                 Innenseite_Poly,
                                                 RB_Innen_1_Farbe,
                                                 RB_Innen_1_Text,
@@ -317,7 +317,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Innenseite2_Poly As New Poly2()
             Innenseite2_Poly.AddPoint(Punkt(1))
             Innenseite2_Poly.AddPoint(Punkt(6))
-            Thermoview.CreateHeatBoundary(BoundaryType.inside,
+            Thermoview.CreateHeatBoundary(BoundaryType.Innen_Rsi013,
                                                 Innenseite2_Poly,
                                                 RB_Innen_2_Farbe,
                                                 RB_Innen_2_Text,
@@ -336,9 +336,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsauswahl
                 ' Any other value leaves the calculation type that CreatePsiThermView set.
                 Case 0, 1
-                    Thermoview.CalculationType = eCalculationType.psiValue
+                    Thermoview.CalculationType = eCalculationType.GesamtEnergieFlussnorm
                 Case 2
-                    Thermoview.CalculationType = eCalculationType.fRSI
+                    Thermoview.CalculationType = eCalculationType.Psi_Berechnung_oberflaechentemp_min
             End Select
             'Massketten--------------------------------------------
             Masskette_einfuegen(Thermoview, Punkt(37), Punkt(35), -0.2, "AD")

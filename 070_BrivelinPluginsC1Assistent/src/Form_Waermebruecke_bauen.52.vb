@@ -176,7 +176,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' This detail reads Auswahl_Material at indices 1 to 8. All of them must have been
             ' initialised before building.
-            pth_det.CreateHeatArea(Poly1, Auswahl_Material(1).AecMaterial, False, PsiTherm.eMeshDensity.middle, False)
+            pth_det.CreateHeatArea(Poly1, Auswahl_Material(1).AecMaterial, False, PsiTherm.eMeshDensity.Normal, False)
 
             'Dämmung
             Dim Poly2 As New Geo2D.Poly2
@@ -191,7 +191,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' The insulation outline wraps around the recess: it goes down the wall, up to
             ' Punkt(9), then in around 8-13-11-6.
-            pth_det.CreateHeatArea(Poly2, Auswahl_Material(2).AecMaterial, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            pth_det.CreateHeatArea(Poly2, Auswahl_Material(2).AecMaterial, False, PsiTherm.eMeshDensity.VeryFine, False)
 
             'Innenputz
             Dim Poly3 As New Geo2D.Poly2
@@ -200,7 +200,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly3.AddPoint(Punkt(4))
             Poly3.AddPoint(Punkt(3))
 
-            pth_det.CreateHeatArea(Poly3, Auswahl_Material(3).AecMaterial, False, PsiTherm.eMeshDensity.middle, False)
+            pth_det.CreateHeatArea(Poly3, Auswahl_Material(3).AecMaterial, False, PsiTherm.eMeshDensity.Normal, False)
 
             'Fensterbank
             Dim Poly4 As New Geo2D.Poly2
@@ -209,7 +209,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly4.AddPoint(Punkt(24))
             Poly4.AddPoint(Punkt(16))
 
-            pth_det.CreateHeatArea(Poly4, Auswahl_Material(7).AecMaterial, False, PsiTherm.eMeshDensity.tenuous, False)
+            pth_det.CreateHeatArea(Poly4, Auswahl_Material(7).AecMaterial, False, PsiTherm.eMeshDensity.Fine, False)
 
             'Flügelrahmen unten
             Dim Poly5 As New Geo2D.Poly2
@@ -218,7 +218,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly5.AddPoint(Punkt(29))
             Poly5.AddPoint(Punkt(30))
 
-            pth_det.CreateHeatArea(Poly5, Auswahl_Material(7).AecMaterial, False, PsiTherm.eMeshDensity.tenuous, False)
+            pth_det.CreateHeatArea(Poly5, Auswahl_Material(7).AecMaterial, False, PsiTherm.eMeshDensity.Fine, False)
 
             'Bodenplatte, Bereich links
             Dim Poly6 As New Geo2D.Poly2
@@ -227,7 +227,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly6.AddPoint(Punkt(18))
             Poly6.AddPoint(Punkt(10))
 
-            pth_det.CreateHeatArea(Poly6, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.middle, False)
+            pth_det.CreateHeatArea(Poly6, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.Normal, False)
 
 
             'Bodenplatte, Bereich unten
@@ -237,7 +237,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly7.AddPoint(Punkt(20))
             Poly7.AddPoint(Punkt(19))
 
-            pth_det.CreateHeatArea(Poly7, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.middle, False)
+            pth_det.CreateHeatArea(Poly7, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.Normal, False)
 
             'Bodenplatte, Bereich unten halbe Breite 
             Dim Poly8 As New Geo2D.Poly2
@@ -246,7 +246,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly8.AddPoint(Punkt(8))
             Poly8.AddPoint(Punkt(7))
 
-            pth_det.CreateHeatArea(Poly8, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.tenuous, False)
+            pth_det.CreateHeatArea(Poly8, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.Fine, False)
 
             'unterer Anbau
             Dim Poly81 As New Geo2D.Poly2
@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly81.AddPoint(Punkt(29))
             Poly81.AddPoint(Punkt(31))
 
-            pth_det.CreateHeatArea(Poly81, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            pth_det.CreateHeatArea(Poly81, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.VeryFine, False)
 
             'Anbau
             Dim Poly9 As New Geo2D.Poly2
@@ -264,7 +264,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly9.AddPoint(Punkt(27))
             Poly9.AddPoint(Punkt(28))
 
-            pth_det.CreateHeatArea(Poly9, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            pth_det.CreateHeatArea(Poly9, Auswahl_Material(4).AecMaterial, False, PsiTherm.eMeshDensity.VeryFine, False)
 
             'Verputzung Bodenplatte
             Dim Poly10 As New Geo2D.Poly2
@@ -273,7 +273,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly10.AddPoint(Punkt(12))
             Poly10.AddPoint(Punkt(11))
 
-            pth_det.CreateHeatArea(Poly10, Auswahl_Material(8).AecMaterial, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            pth_det.CreateHeatArea(Poly10, Auswahl_Material(8).AecMaterial, False, PsiTherm.eMeshDensity.VeryFine, False)
 
             'Abschlussverputzung Holzhaus
             Dim Poly11 As New Geo2D.Poly2
@@ -282,7 +282,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly11.AddPoint(Punkt(26))
             Poly11.AddPoint(Punkt(21))
 
-            pth_det.CreateHeatArea(Poly11, Auswahl_Material(5).AecMaterial, False, PsiTherm.eMeshDensity.middle, False)
+            pth_det.CreateHeatArea(Poly11, Auswahl_Material(5).AecMaterial, False, PsiTherm.eMeshDensity.Normal, False)
 
             'Haus
             Dim Poly12 As New Geo2D.Poly2
@@ -291,7 +291,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly12.AddPoint(Punkt(25))
             Poly12.AddPoint(Punkt(22))
 
-            pth_det.CreateHeatArea(Poly12, Auswahl_Material(6).AecMaterial, False, PsiTherm.eMeshDensity.middle, False)
+            pth_det.CreateHeatArea(Poly12, Auswahl_Material(6).AecMaterial, False, PsiTherm.eMeshDensity.Normal, False)
 
 
             '-----------------------------------------------------------------------------------
@@ -307,7 +307,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Geometrie_Frei.AddPoint(Punkt(14))
             ' The outer face is split at Punkt(14) so that the face along the wall and the top
             ' face each get their own boundary set, 1 and 2.
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Geometrie_Frei, Me.RB_Aussen_1_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Aussen_4, Geometrie_Frei, Me.RB_Aussen_1_Farbe,
                                           Me.RB_Aussen_1_Text, Me.RB_Aussen_1_Psi_Temp, Me.RB_Aussen_1_Psi_Rs,
                                           Me.RB_Aussen_1_f_Temp, Me.RB_Aussen_1_f_Rs)
             'Anbau
@@ -315,7 +315,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Geometrie_Frei2.AddPoint(Punkt(14))
             Geometrie_Frei2.AddPoint(Punkt(28))
 
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.outside, Geometrie_Frei2, Me.RB_Aussen_2_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Aussen_4, Geometrie_Frei2, Me.RB_Aussen_2_Farbe,
                                           Me.RB_Aussen_2_Text, Me.RB_Aussen_2_Psi_Temp, Me.RB_Aussen_2_Psi_Rs,
                                           Me.RB_Aussen_2_f_Temp, Me.RB_Aussen_2_f_Rs)
 
@@ -325,14 +325,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Geometrie_kont.AddPoint(Punkt(25))
             ' The two inner boundaries meet at Punkt(22). One runs along y = 0 to the right, the
             ' other down along x = 0.
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Geometrie_kont, Me.RB_Innen_1_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Geometrie_kont, Me.RB_Innen_1_Farbe,
                                            Me.RB_Innen_1_Text, Me.RB_Innen_1_Psi_Temp, Me.RB_Innen_1_Psi_Rs,
                                            Me.RB_Innen_1_f_Temp, Me.RB_Innen_1_f_Rs)
             'boden
             Dim Geometrie_kont2 As New Geo2D.Poly2
             Geometrie_kont2.AddPoint(Punkt(22))
             Geometrie_kont2.AddPoint(Punkt(1))
-            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Geometrie_kont2, Me.RB_Innen_2_Farbe,
+            pth_det.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Geometrie_kont2, Me.RB_Innen_2_Farbe,
                                            Me.RB_Innen_2_Text, Me.RB_Innen_2_Psi_Temp, Me.RB_Innen_2_Psi_Rs,
                                            Me.RB_Innen_2_f_Temp, Me.RB_Innen_2_f_Rs)
 
@@ -350,9 +350,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case BerechnungsTyp
                 ' Any other value leaves CalculationType as the new view set it.
                 Case 0, 1
-                    pth_det.CalculationType = PsiTherm.eCalculationType.psiValue
+                    pth_det.CalculationType = PsiTherm.eCalculationType.Cartesian
                 Case 2
-                    pth_det.CalculationType = PsiTherm.eCalculationType.fRSI
+                    pth_det.CalculationType = PsiTherm.eCalculationType.SymetricX
             End Select
 
             ' The dimension chains follow the same two edges as the exterior boundaries, offset by

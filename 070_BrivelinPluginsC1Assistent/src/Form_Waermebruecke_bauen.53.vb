@@ -116,7 +116,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Mauerwerk_1.AddPoint(Punkt(6))
         Polygon_Mauerwerk_1.AddPoint(Punkt(5))
         Dim Mauerwerk As IAECMaterial = Auswahl_Material(1).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Mauerwerk_1, Mauerwerk, False, eMeshDensity.middle, False)
+        aDetail.CreateHeatArea(Polygon_Mauerwerk_1, Mauerwerk, False, eMeshDensity.Normal, False)
 
         Dim Polygon_Putz As New Poly2
         Polygon_Putz.AddPoint(Punkt(2))
@@ -124,7 +124,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Putz.AddPoint(Punkt(7))
         Polygon_Putz.AddPoint(Punkt(6))
         Dim Putz As IAECMaterial = Auswahl_Material(2).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Putz, Putz, False, eMeshDensity.veryTenuous, False)
+        aDetail.CreateHeatArea(Polygon_Putz, Putz, False, eMeshDensity.VeryFine, False)
 
         Dim Polygon_Mauerwerk_2 As New Poly2
         Polygon_Mauerwerk_2.AddPoint(Punkt(3))
@@ -132,7 +132,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Mauerwerk_2.AddPoint(Punkt(8))
         Polygon_Mauerwerk_2.AddPoint(Punkt(7))
         Dim Mauerwerk_2 As IAECMaterial = Auswahl_Material(1).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Mauerwerk_2, Mauerwerk_2, False, eMeshDensity.middle, False)
+        aDetail.CreateHeatArea(Polygon_Mauerwerk_2, Mauerwerk_2, False, eMeshDensity.Normal, False)
 
         'unterer Teil, Beton unten
         Select Case Index_Berechungsart
@@ -146,7 +146,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Polygon_Estrich_2.AddPoint(Punkt(12))
                 Polygon_Estrich_2.AddPoint(Punkt(11))
                 Dim Estrich_2 As IAECMaterial = Auswahl_Material(0).AecMaterial
-                aDetail.CreateHeatArea(Polygon_Estrich_2, Estrich_2, True, eMeshDensity.veryTenuous, False)
+                aDetail.CreateHeatArea(Polygon_Estrich_2, Estrich_2, True, eMeshDensity.VeryFine, False)
 
                 Dim Polygon_Estrich_2_2 As New Poly2
                 Polygon_Estrich_2_2.AddPoint(Punkt(11))
@@ -154,7 +154,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Polygon_Estrich_2_2.AddPoint(Punkt(26))
                 Polygon_Estrich_2_2.AddPoint(Punkt(25))
                 Dim Estrich_2_2 As IAECMaterial = Auswahl_Material(0).AecMaterial
-                aDetail.CreateHeatArea(Polygon_Estrich_2_2, Estrich_2_2, True, eMeshDensity.middle, False)
+                aDetail.CreateHeatArea(Polygon_Estrich_2_2, Estrich_2_2, True, eMeshDensity.Angle, False)
 
             Case 2
                 Dim Polygon_Stahlbeton_1 As New Poly2
@@ -163,7 +163,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Polygon_Stahlbeton_1.AddPoint(Punkt(12))
                 Polygon_Stahlbeton_1.AddPoint(Punkt(11))
                 Dim Stahlbeton_1 As IAECMaterial = Auswahl_Material(5).AecMaterial
-                aDetail.CreateHeatArea(Polygon_Stahlbeton_1, Stahlbeton_1, False, eMeshDensity.veryTenuous, False)
+                aDetail.CreateHeatArea(Polygon_Stahlbeton_1, Stahlbeton_1, False, eMeshDensity.VeryFine, False)
 
                 Dim Polygon_Stahlbeton_1_2 As New Poly2
                 Polygon_Stahlbeton_1_2.AddPoint(Punkt(11))
@@ -171,7 +171,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Polygon_Stahlbeton_1_2.AddPoint(Punkt(26))
                 Polygon_Stahlbeton_1_2.AddPoint(Punkt(25))
                 Dim Stahlbeton_1_2 As IAECMaterial = Auswahl_Material(6).AecMaterial
-                aDetail.CreateHeatArea(Polygon_Stahlbeton_1_2, Stahlbeton_1_2, False, eMeshDensity.middle, False)
+                aDetail.CreateHeatArea(Polygon_Stahlbeton_1_2, Stahlbeton_1_2, False, eMeshDensity.Angle, False)
         End Select
 
         Dim Polygon_Putz_3 As New Poly2
@@ -180,7 +180,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Putz_3.AddPoint(Punkt(17))
         Polygon_Putz_3.AddPoint(Punkt(16))
         Dim Putz_3 As IAECMaterial = Auswahl_Material(4).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Putz_3, Putz_3, False, eMeshDensity.middle, False)
+        aDetail.CreateHeatArea(Polygon_Putz_3, Putz_3, False, eMeshDensity.Normal, False)
 
         Dim Polygon_Putz_4 As New Poly2
         Polygon_Putz_4.AddPoint(Punkt(20))
@@ -188,7 +188,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Putz_4.AddPoint(Punkt(23))
         Polygon_Putz_4.AddPoint(Punkt(22))
         Dim Putz_4 As IAECMaterial = Auswahl_Material(4).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Putz_4, Putz_4, False, eMeshDensity.middle, False)
+        aDetail.CreateHeatArea(Polygon_Putz_4, Putz_4, False, eMeshDensity.Normal, False)
 
         Dim Polygon_Daemmschicht_2_1_1 As New Poly2
         Polygon_Daemmschicht_2_1_1.AddPoint(Punkt(9))
@@ -196,7 +196,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Daemmschicht_2_1_1.AddPoint(Punkt(15))
         Polygon_Daemmschicht_2_1_1.AddPoint(Punkt(13))
         Dim Daemmschicht_2_1_1 As IAECMaterial = Auswahl_Material(4).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Daemmschicht_2_1_1, Daemmschicht_2_1_1, False, eMeshDensity.tenuous, False)
+        aDetail.CreateHeatArea(Polygon_Daemmschicht_2_1_1, Daemmschicht_2_1_1, False, eMeshDensity.Fine, False)
 
         Dim Polygon_Daemmschicht_2_1_2 As New Poly2
         Polygon_Daemmschicht_2_1_2.AddPoint(Punkt(5))
@@ -204,7 +204,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Daemmschicht_2_1_2.AddPoint(Punkt(19))
         Polygon_Daemmschicht_2_1_2.AddPoint(Punkt(20))
         Dim Daemmschicht_2_1_2 As IAECMaterial = Auswahl_Material(4).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Daemmschicht_2_1_2, Daemmschicht_2_1_2, False, eMeshDensity.tenuous, False)
+        aDetail.CreateHeatArea(Polygon_Daemmschicht_2_1_2, Daemmschicht_2_1_2, False, eMeshDensity.Fine, False)
 
 
         Dim Polygon_Luft_1_1 As New Poly2
@@ -213,7 +213,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Luft_1_1.AddPoint(Punkt(16))
         Polygon_Luft_1_1.AddPoint(Punkt(18))
         Dim Luft_1_1 As IAECMaterial = Auswahl_Material(3).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Luft_1_1, Luft_1_1, False, eMeshDensity.tenuous, False)
+        aDetail.CreateHeatArea(Polygon_Luft_1_1, Luft_1_1, False, eMeshDensity.Fine, False)
 
         Dim Polygon_Luft_1_2 As New Poly2
         Polygon_Luft_1_2.AddPoint(Punkt(21))
@@ -221,20 +221,20 @@ Partial Public Class Form_Waermebruecke_bauen
         Polygon_Luft_1_2.AddPoint(Punkt(24))
         Polygon_Luft_1_2.AddPoint(Punkt(23))
         Dim Luft_1_2 As IAECMaterial = Auswahl_Material(3).AecMaterial
-        aDetail.CreateHeatArea(Polygon_Luft_1_2, Luft_1_2, False, eMeshDensity.tenuous, False)
+        aDetail.CreateHeatArea(Polygon_Luft_1_2, Luft_1_2, False, eMeshDensity.Fine, False)
 
         'Innenrand Kante 1 raus für Erster Punkt Waermeschluss
         Dim Polygon_Innenrand_2_1 As New Poly2
         Polygon_Innenrand_2_1.AddPoint(Punkt(1))
         Polygon_Innenrand_2_1.AddPoint(Punkt(22))
-        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                                    RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         'Innenrand Kante 1 raus nach Innenluft
         Dim Polygon_Innenrand_3_1 As New Poly2
         Polygon_Innenrand_3_1.AddPoint(Punkt(22))
         Polygon_Innenrand_3_1.AddPoint(Punkt(24))
-        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_3_1, RB_Innen_3_Farbe, RB_Innen_3_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_3_1, RB_Innen_3_Farbe, RB_Innen_3_Text, _
                                    RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
@@ -243,13 +243,13 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim Polygon_Innenrand_2_2 As New Poly2
         Polygon_Innenrand_2_2.AddPoint(Punkt(4))
         Polygon_Innenrand_2_2.AddPoint(Punkt(17))
-        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                                    RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim Polygon_Innenrand_3_2 As New Poly2
         Polygon_Innenrand_3_2.AddPoint(Punkt(17))
         Polygon_Innenrand_3_2.AddPoint(Punkt(18))
-        aDetail.CreateHeatBoundary(BoundaryType.inside, Polygon_Innenrand_3_2, RB_Innen_3_Farbe, RB_Innen_3_Text, _
+        aDetail.CreateHeatBoundary(BoundaryType.HeatBoundary, Polygon_Innenrand_3_2, RB_Innen_3_Farbe, RB_Innen_3_Text, _
                                    RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
         Select Case Index_Berechungsart
@@ -259,7 +259,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Dim Polygon_Erdreich_1 As New Poly2
                 Polygon_Erdreich_1.AddPoint(Punkt(9))
                 Polygon_Erdreich_1.AddPoint(Punkt(10))
-                aDetail.CreateHeatBoundary(BoundaryType.earth, Polygon_Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, _
+                aDetail.CreateHeatBoundary(BoundaryType.Ground, Polygon_Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, _
                                            RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
                 Dim PV1_1 As Vector2 = Punkt(30)
                 Dim PV1_2 As Vector2 = Punkt(31)
@@ -271,15 +271,15 @@ Partial Public Class Form_Waermebruecke_bauen
                 Dim Polygon_Erdreich_1 As New Poly2
                 Polygon_Erdreich_1.AddPoint(Punkt(25))
                 Polygon_Erdreich_1.AddPoint(Punkt(26))
-                aDetail.CreateHeatBoundary(BoundaryType.earth, Polygon_Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, _
+                aDetail.CreateHeatBoundary(BoundaryType.Ground, Polygon_Erdreich_1, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, _
                                            RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
         End Select
 
         Select Case Index_Berechungsart
             Case 0, 1
-                aDetail.CalculationType = eCalculationType.psiValue
+                aDetail.CalculationType = eCalculationType.UValue
             Case 2
-                aDetail.CalculationType = eCalculationType.fRSI
+                aDetail.CalculationType = eCalculationType.KSite_3D_Element
         End Select
 
         ' The dimension chain under the slab is drawn only for indices 0 and 1, the same cases

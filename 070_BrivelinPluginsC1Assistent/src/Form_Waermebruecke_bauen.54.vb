@@ -102,21 +102,21 @@ Partial Public Class Form_Waermebruecke_bauen
         Gebietsumriss1.AddPoint(Punkt(6))
         Gebietsumriss1.AddPoint(Punkt(5))
         Dim Material_1 As IAECMaterial = Me.Auswahl_Material(1).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss1, Material_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss1, Material_1, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense, False)
         Dim Gebietsumriss2 As New CyMath.Geo2D.Poly2()
         Gebietsumriss2.AddPoint(Punkt(2))
         Gebietsumriss2.AddPoint(Punkt(3))
         Gebietsumriss2.AddPoint(Punkt(7))
         Gebietsumriss2.AddPoint(Punkt(6))
         Dim Material_2 As IAECMaterial = Me.Auswahl_Material(2).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss2, Material_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss2, Material_2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense2, False)
         Dim Gebietsumriss3 As New CyMath.Geo2D.Poly2()
         Gebietsumriss3.AddPoint(Punkt(3))
         Gebietsumriss3.AddPoint(Punkt(4))
         Gebietsumriss3.AddPoint(Punkt(8))
         Gebietsumriss3.AddPoint(Punkt(7))
         Dim Material_3 As IAECMaterial = Me.Auswahl_Material(1).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss3, Material_3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss3, Material_3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense, False)
 
 
         Select Case Berechnungsart
@@ -127,14 +127,14 @@ Partial Public Class Form_Waermebruecke_bauen
                 Gebietsumriss7.AddPoint(Punkt(12))
                 Gebietsumriss7.AddPoint(Punkt(11))
                 Dim Material_7 As IAECMaterial = Me.Auswahl_Material(5).AecMaterial
-                psiView.CreateHeatArea(Gebietsumriss7, Material_7, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                psiView.CreateHeatArea(Gebietsumriss7, Material_7, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense2, False)
                 Dim Gebietsumriss8 As New CyMath.Geo2D.Poly2()
                 Gebietsumriss8.AddPoint(Punkt(11))
                 Gebietsumriss8.AddPoint(Punkt(12))
                 Gebietsumriss8.AddPoint(Punkt(26))
                 Gebietsumriss8.AddPoint(Punkt(25))
                 Dim Material_8 As IAECMaterial = Me.Auswahl_Material(6).AecMaterial
-                psiView.CreateHeatArea(Gebietsumriss8, Material_8, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                psiView.CreateHeatArea(Gebietsumriss8, Material_8, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense2, False)
                 Dim Gebietsumriss9 As New CyMath.Geo2D.Poly2()
                 Gebietsumriss9.AddPoint(Punkt(25))
                 Gebietsumriss9.AddPoint(Punkt(26))
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Types 0 and 1 fill the lowest band from selector 0 and pass True, whereas type 2
                 ' uses selector 6 and passes False.
                 Dim Material_9 As IAECMaterial = Me.Auswahl_Material(0).AecMaterial
-                psiView.CreateHeatArea(Gebietsumriss9, Material_9, True, Brivelin.PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+                psiView.CreateHeatArea(Gebietsumriss9, Material_9, True, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense3, False)
 
             Case 2
 
@@ -153,21 +153,21 @@ Partial Public Class Form_Waermebruecke_bauen
                 Gebietsumriss7.AddPoint(Punkt(12))
                 Gebietsumriss7.AddPoint(Punkt(11))
                 Dim Material_7 As IAECMaterial = Me.Auswahl_Material(5).AecMaterial
-                psiView.CreateHeatArea(Gebietsumriss7, Material_7, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                psiView.CreateHeatArea(Gebietsumriss7, Material_7, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense2, False)
                 Dim Gebietsumriss8 As New CyMath.Geo2D.Poly2()
                 Gebietsumriss8.AddPoint(Punkt(11))
                 Gebietsumriss8.AddPoint(Punkt(12))
                 Gebietsumriss8.AddPoint(Punkt(26))
                 Gebietsumriss8.AddPoint(Punkt(25))
                 Dim Material_8 As IAECMaterial = Me.Auswahl_Material(6).AecMaterial
-                psiView.CreateHeatArea(Gebietsumriss8, Material_8, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+                psiView.CreateHeatArea(Gebietsumriss8, Material_8, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense2, False)
                 Dim Gebietsumriss9 As New CyMath.Geo2D.Poly2()
                 Gebietsumriss9.AddPoint(Punkt(25))
                 Gebietsumriss9.AddPoint(Punkt(26))
                 Gebietsumriss9.AddPoint(Punkt(28))
                 Gebietsumriss9.AddPoint(Punkt(27))
                 Dim Material_9 As IAECMaterial = Me.Auswahl_Material(6).AecMaterial
-                psiView.CreateHeatArea(Gebietsumriss9, Material_9, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+                psiView.CreateHeatArea(Gebietsumriss9, Material_9, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense3, False)
         End Select
 
         ' The two edge strips take selector 4, the same as the layer-4 areas below them.
@@ -177,14 +177,14 @@ Partial Public Class Form_Waermebruecke_bauen
         Gebietsumriss6.AddPoint(Punkt(17))
         Gebietsumriss6.AddPoint(Punkt(16))
         Dim Material_6 As IAECMaterial = Me.Auswahl_Material(4).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss6, Material_6, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss6, Material_6, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense, False)
         Dim Gebietsumriss16 As New CyMath.Geo2D.Poly2()
         Gebietsumriss16.AddPoint(Punkt(20))
         Gebietsumriss16.AddPoint(Punkt(21))
         Gebietsumriss16.AddPoint(Punkt(23))
         Gebietsumriss16.AddPoint(Punkt(22))
         Dim Material_16 As IAECMaterial = Me.Auswahl_Material(4).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss16, Material_16, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss16, Material_16, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense, False)
 
 
         ' Areas 4 and 5 both take selector 4 and lie at the depth of layer 4, to the left and
@@ -195,7 +195,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Gebietsumriss4.AddPoint(Punkt(15))
         Gebietsumriss4.AddPoint(Punkt(13))
         Dim Material_4 As IAECMaterial = Me.Auswahl_Material(4).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss4, Material_4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss4, Material_4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense1, False)
 
         Dim Gebietsumriss5 As New CyMath.Geo2D.Poly2()
         Gebietsumriss5.AddPoint(Punkt(5))
@@ -203,7 +203,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Gebietsumriss5.AddPoint(Punkt(19))
         Gebietsumriss5.AddPoint(Punkt(20))
         Dim Material_5 As IAECMaterial = Me.Auswahl_Material(4).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss5, Material_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss5, Material_5, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense1, False)
 
         ' Areas 13 and 14 form the layer-3 band beside the edge strips and take selector 3.
         Dim Gebietsumriss13 As New CyMath.Geo2D.Poly2()
@@ -212,7 +212,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Gebietsumriss13.AddPoint(Punkt(16))
         Gebietsumriss13.AddPoint(Punkt(18))
         Dim Material_13 As IAECMaterial = Me.Auswahl_Material(3).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss13, Material_13, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss13, Material_13, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense1, False)
 
         Dim Gebietsumriss14 As New CyMath.Geo2D.Poly2()
         Gebietsumriss14.AddPoint(Punkt(21))
@@ -220,7 +220,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Gebietsumriss14.AddPoint(Punkt(24))
         Gebietsumriss14.AddPoint(Punkt(23))
         Dim Material_14 As IAECMaterial = Me.Auswahl_Material(3).AecMaterial
-        psiView.CreateHeatArea(Gebietsumriss14, Material_14, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+        psiView.CreateHeatArea(Gebietsumriss14, Material_14, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.eMesh_Dense1, False)
 
 
         ' Both wall faces share the RB_Innen_2 values and both floor surfaces share RB_Innen_3, so
@@ -228,24 +228,24 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim R_Boundary_10 As New CyMath.Geo2D.Poly2()
         R_Boundary_10.AddPoint(Punkt(1))
         R_Boundary_10.AddPoint(Punkt(22))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_10, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         ' This run starts at the wall face and so also covers the top of the 0.02 edge strip.
         Dim R_Boundary_11 As New CyMath.Geo2D.Poly2()
         R_Boundary_11.AddPoint(Punkt(22))
         R_Boundary_11.AddPoint(Punkt(24))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_11, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_11, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
         Dim R_Boundary_12 As New CyMath.Geo2D.Poly2()
         R_Boundary_12.AddPoint(Punkt(4))
         R_Boundary_12.AddPoint(Punkt(17))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_12, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_12, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim R_Boundary_13 As New CyMath.Geo2D.Poly2()
         R_Boundary_13.AddPoint(Punkt(17))
         R_Boundary_13.AddPoint(Punkt(18))
-        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, R_Boundary_13, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+        psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Heat_Boundary, R_Boundary_13, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
         ' Type 0 puts the outer boundary directly under layer 6 and adds a U-value section, and
@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Dim R_Boundary_20 As New CyMath.Geo2D.Poly2()
                 R_Boundary_20.AddPoint(Punkt(25))
                 R_Boundary_20.AddPoint(Punkt(26))
-                psiView.CreateHeatBoundary(PsiTherm.BoundaryType.earth, R_Boundary_20, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Outer_Boundary_Temperature, R_Boundary_20, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
                 ' The section runs vertically at half the side extension, from the floor surface
                 ' down to the underside of layer 6. Its effective length is the full model width
                 ' from Wirkungslaenge(1).
@@ -264,14 +264,14 @@ Partial Public Class Form_Waermebruecke_bauen
                 Dim R_Boundary_20 As New CyMath.Geo2D.Poly2()
                 R_Boundary_20.AddPoint(Punkt(27))
                 R_Boundary_20.AddPoint(Punkt(28))
-                psiView.CreateHeatBoundary(PsiTherm.BoundaryType.earth, R_Boundary_20, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                psiView.CreateHeatBoundary(PsiTherm.BoundaryType.Outer_Boundary_Temperature, R_Boundary_20, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
         End Select
 
         Select Case Berechnungsart
             Case 0, 1
-                psiView.CalculationType = PsiTherm.eCalculationType.psiValue
+                psiView.CalculationType = PsiTherm.eCalculationType.Calculation_Originaltemp
             Case 2
-                psiView.CalculationType = PsiTherm.eCalculationType.fRSI
+                psiView.CalculationType = PsiTherm.eCalculationType.Calculation_Originaltemp_2D
         End Select
 
         ' The dimension chain along the underside of layer 6 is added only for types 0 and 1.

@@ -151,7 +151,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Material_Umgebung_Putz = Auswahl_Material(1).AecMaterial
       ' Auswahl_Material(1) is used for both outer layers of the upper wall and the lower wall, so
       ' the two faces cannot differ.
-      psiDetail.CreateHeatArea(A_Putz_Aussen_1, Material_Umgebung_Putz, False, eMeshDensity.middle, False)
+      psiDetail.CreateHeatArea(A_Putz_Aussen_1, Material_Umgebung_Putz, False, eMeshDensity.Normal, False)
 
       Dim A_Mauerwerk_1 As New Poly2
       A_Mauerwerk_1.AddPoint(Punkt(2))
@@ -159,7 +159,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Mauerwerk_1.AddPoint(Punkt(7))
       A_Mauerwerk_1.AddPoint(Punkt(6))
       Dim M_Mauerwerk_1 As IAECMaterial = Auswahl_Material(2).AecMaterial
-      psiDetail.CreateHeatArea(A_Mauerwerk_1, M_Mauerwerk_1, False, eMeshDensity.gross, False)
+      psiDetail.CreateHeatArea(A_Mauerwerk_1, M_Mauerwerk_1, False, eMeshDensity.Coarse, False)
 
       Dim A_Putz_Aussen_2 As New Poly2
       A_Putz_Aussen_2.AddPoint(Punkt(3))
@@ -167,7 +167,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Putz_Aussen_2.AddPoint(Punkt(8))
       A_Putz_Aussen_2.AddPoint(Punkt(7))
       Dim M_Putz_Aussen_2 As IAECMaterial = Auswahl_Material(1).AecMaterial
-      psiDetail.CreateHeatArea(A_Putz_Aussen_2, M_Putz_Aussen_2, False, eMeshDensity.middle, False)
+      psiDetail.CreateHeatArea(A_Putz_Aussen_2, M_Putz_Aussen_2, False, eMeshDensity.Normal, False)
 
       Dim A_Stahlbeton_1 As New Poly2
       A_Stahlbeton_1.AddPoint(Punkt(9))
@@ -175,7 +175,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Stahlbeton_1.AddPoint(Punkt(12))
       A_Stahlbeton_1.AddPoint(Punkt(11))
       Dim M_Stahlbeton_1 As IAECMaterial = Auswahl_Material(6).AecMaterial
-      psiDetail.CreateHeatArea(A_Stahlbeton_1, M_Stahlbeton_1, False, eMeshDensity.gross, False)
+      psiDetail.CreateHeatArea(A_Stahlbeton_1, M_Stahlbeton_1, False, eMeshDensity.Coarse, False)
 
       Dim A_Mauerwerk_4 As New Poly2
       ' Material 1 is on both faces of the lower wall, and material 3 is its core.
@@ -184,7 +184,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Mauerwerk_4.AddPoint(Punkt(32))
       A_Mauerwerk_4.AddPoint(Punkt(31))
       Dim M_Mauerwerk_4 As IAECMaterial = Auswahl_Material(1).AecMaterial
-      psiDetail.CreateHeatArea(A_Mauerwerk_4, M_Mauerwerk_4, False, eMeshDensity.middle, False)
+      psiDetail.CreateHeatArea(A_Mauerwerk_4, M_Mauerwerk_4, False, eMeshDensity.Normal, False)
 
       Dim M_Mauerwerk_3 As IAECMaterial = Auswahl_Material(3).AecMaterial
       Dim A_Mauerwerk_3 As New Poly2
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Mauerwerk_3.AddPoint(Punkt(26))
       A_Mauerwerk_3.AddPoint(Punkt(30))
       A_Mauerwerk_3.AddPoint(Punkt(31))
-      psiDetail.CreateHeatArea(A_Mauerwerk_3, M_Mauerwerk_3, False, eMeshDensity.gross, False)
+      psiDetail.CreateHeatArea(A_Mauerwerk_3, M_Mauerwerk_3, False, eMeshDensity.Coarse, False)
 
       Dim M_Mauerwerk_2 As IAECMaterial = Auswahl_Material(1).AecMaterial
       Dim A_Mauerwerk_2 As New Poly2
@@ -200,7 +200,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Mauerwerk_2.AddPoint(Punkt(26))
       A_Mauerwerk_2.AddPoint(Punkt(30))
       A_Mauerwerk_2.AddPoint(Punkt(29))
-      psiDetail.CreateHeatArea(A_Mauerwerk_2, M_Mauerwerk_2, False, eMeshDensity.middle, False)
+      psiDetail.CreateHeatArea(A_Mauerwerk_2, M_Mauerwerk_2, False, eMeshDensity.Normal, False)
 
       Dim M_Putz_Aussen_5 As IAECMaterial = Auswahl_Material(5).AecMaterial
       Dim A_Putz_Aussen_5 As New Poly2
@@ -209,7 +209,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Putz_Aussen_5.AddPoint(Punkt(15))
       A_Putz_Aussen_5.AddPoint(Punkt(17))
       A_Putz_Aussen_5.AddPoint(Punkt(16))
-      psiDetail.CreateHeatArea(A_Putz_Aussen_5, M_Putz_Aussen_5, False, eMeshDensity.middle, False)
+      psiDetail.CreateHeatArea(A_Putz_Aussen_5, M_Putz_Aussen_5, False, eMeshDensity.Normal, False)
 
       Dim A_Putz_Aussen_4 As New Poly2
       A_Putz_Aussen_4.AddPoint(Punkt(20))
@@ -217,7 +217,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Putz_Aussen_4.AddPoint(Punkt(23))
       A_Putz_Aussen_4.AddPoint(Punkt(22))
       Dim M_Putz_Aussen_4 As IAECMaterial = Auswahl_Material(5).AecMaterial
-      psiDetail.CreateHeatArea(A_Putz_Aussen_4, M_Putz_Aussen_4, False, eMeshDensity.middle, False)
+      psiDetail.CreateHeatArea(A_Putz_Aussen_4, M_Putz_Aussen_4, False, eMeshDensity.Normal, False)
 
       Dim M_Putz_Aussen_1 As IAECMaterial = Auswahl_Material(5).AecMaterial
       Dim A_Putz_Aussen_3 As New Poly2
@@ -227,7 +227,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Putz_Aussen_3.AddPoint(Punkt(13))
       ' The two layers directly on the slab and the insulation zones above them get Fine meshing,
       ' because they are thinner than the wall and slab zones.
-      psiDetail.CreateHeatArea(A_Putz_Aussen_3, M_Putz_Aussen_1, False, eMeshDensity.tenuous, False)
+      psiDetail.CreateHeatArea(A_Putz_Aussen_3, M_Putz_Aussen_1, False, eMeshDensity.Fine, False)
 
       Dim A_Estrich_1 As New Poly2
       A_Estrich_1.AddPoint(Punkt(5))
@@ -235,7 +235,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Estrich_1.AddPoint(Punkt(19))
       A_Estrich_1.AddPoint(Punkt(20))
       Dim M_Estrich_1 As IAECMaterial = Auswahl_Material(5).AecMaterial
-      psiDetail.CreateHeatArea(A_Estrich_1, M_Estrich_1, False, eMeshDensity.tenuous, False)
+      psiDetail.CreateHeatArea(A_Estrich_1, M_Estrich_1, False, eMeshDensity.Fine, False)
 
       Dim M_Daemmung_2 As IAECMaterial = Auswahl_Material(4).AecMaterial
       Dim A_Daemmung_2 As New Poly2
@@ -243,7 +243,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Daemmung_2.AddPoint(Punkt(14))
       A_Daemmung_2.AddPoint(Punkt(16))
       A_Daemmung_2.AddPoint(Punkt(18))
-      psiDetail.CreateHeatArea(A_Daemmung_2, M_Daemmung_2, False, eMeshDensity.tenuous, False)
+      psiDetail.CreateHeatArea(A_Daemmung_2, M_Daemmung_2, False, eMeshDensity.Fine, False)
 
       Dim M_Daemmung_1 As IAECMaterial = Auswahl_Material(4).AecMaterial
       Dim A_Daemmung_1 As New Poly2
@@ -251,7 +251,7 @@ Partial Public Class Form_Waermebruecke_bauen
       A_Daemmung_1.AddPoint(Punkt(19))
       A_Daemmung_1.AddPoint(Punkt(24))
       A_Daemmung_1.AddPoint(Punkt(23))
-      psiDetail.CreateHeatArea(A_Daemmung_1, M_Daemmung_1, False, eMeshDensity.tenuous, False)
+      psiDetail.CreateHeatArea(A_Daemmung_1, M_Daemmung_1, False, eMeshDensity.Fine, False)
 
       '-------------------------------------------------
       'Stuerung der Randbedingungen
@@ -262,46 +262,46 @@ Partial Public Class Form_Waermebruecke_bauen
       RB_Innen_2.AddPoint(Punkt(4))
       RB_Innen_2.AddPoint(Punkt(17))
 
-      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
       Dim RB_Innen_3 As New Poly2
       RB_Innen_3.AddPoint(Punkt(17))
       RB_Innen_3.AddPoint(Punkt(18))
-      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
 
       Dim RB_Innen_2a As New Poly2
       RB_Innen_2a.AddPoint(Punkt(1))
       RB_Innen_2a.AddPoint(Punkt(22))
-      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_2a, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_2a, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
       Dim RB_Innen_3a As New Poly2
       RB_Innen_3a.AddPoint(Punkt(22))
       RB_Innen_3a.AddPoint(Punkt(24))
-      psiDetail.CreateHeatBoundary(BoundaryType.inside, RB_Innen_3a, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_Interior, RB_Innen_3a, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
       ' Unheated boundaries cover the slab underside and the lower wall faces. Set 3 is used for
       ' the horizontal edges and set 2 for the vertical ones.
       Dim RB_Unbeheizt_3 As New Poly2
       RB_Unbeheizt_3.AddPoint(Punkt(11))
       RB_Unbeheizt_3.AddPoint(Punkt(25))
-      psiDetail.CreateHeatBoundary(BoundaryType.free, RB_Unbeheizt_3, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, _
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_SemiExterior, RB_Unbeheizt_3, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, _
                                    RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
 
       Dim RB_Unbeheizt_2 As New Poly2
       RB_Unbeheizt_2.AddPoint(Punkt(25))
       RB_Unbeheizt_2.AddPoint(Punkt(29))
-      psiDetail.CreateHeatBoundary(BoundaryType.free, RB_Unbeheizt_2, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_SemiExterior, RB_Unbeheizt_2, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
 
       Dim RB_Unbeheizt_3a As New Poly2
       RB_Unbeheizt_3a.AddPoint(Punkt(12))
       RB_Unbeheizt_3a.AddPoint(Punkt(28))
-      psiDetail.CreateHeatBoundary(BoundaryType.free, RB_Unbeheizt_3a, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_SemiExterior, RB_Unbeheizt_3a, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
 
       Dim RB_Unbeheizt_2a As New Poly2
       RB_Unbeheizt_2a.AddPoint(Punkt(28))
       RB_Unbeheizt_2a.AddPoint(Punkt(32))
-      psiDetail.CreateHeatBoundary(BoundaryType.free, RB_Unbeheizt_2a, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
+      psiDetail.CreateHeatBoundary(BoundaryType.BC_SemiExterior, RB_Unbeheizt_2a, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
 
       'U-Wert Rechnung
       psiDetail.CreateUValueSection(Punkt(40), Punkt(41), "U1", Wirkungslaenge(1), 0.6)
@@ -310,10 +310,10 @@ Partial Public Class Form_Waermebruecke_bauen
       Select Case (Berechnungsart)
         Case 0, 1
           'Design Code  ("EN 10211")
-          psiDetail.CalculationType = eCalculationType.psiValue
+          psiDetail.CalculationType = eCalculationType.Design
         Case 2
           'Psi-Only-Code ("EN 10211 (ΨI)")
-          psiDetail.CalculationType = eCalculationType.fRSI
+          psiDetail.CalculationType = eCalculationType.LinearOnly
       End Select
 
       ' The dimension chain along the slab is only added for the Design modes 0 and 1.

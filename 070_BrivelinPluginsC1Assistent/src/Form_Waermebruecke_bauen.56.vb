@@ -135,7 +135,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(2))
             Poly.AddPoint(Punkt(6))
             Poly.AddPoint(Punkt(5))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.DefaultDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(2))
@@ -144,98 +144,98 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(6))
             ' The middle wall layer, the slab and the lower wall core use DenseDensity. The outer
             ' wall layers use DefaultDensity, and the floor and layer-7 regions use MeshDensity1.
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(2).AecMaterial, False, eMeshDensity.DenseDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(3))
             Poly.AddPoint(Punkt(4))
             Poly.AddPoint(Punkt(8))
             Poly.AddPoint(Punkt(7))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.DefaultDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(9))
             Poly.AddPoint(Punkt(10))
             Poly.AddPoint(Punkt(12))
             Poly.AddPoint(Punkt(11))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(6).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(6).AecMaterial, False, eMeshDensity.DenseDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(27))
             Poly.AddPoint(Punkt(28))
             Poly.AddPoint(Punkt(32))
             Poly.AddPoint(Punkt(31))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.DefaultDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(27))
             Poly.AddPoint(Punkt(26))
             Poly.AddPoint(Punkt(30))
             Poly.AddPoint(Punkt(31))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(3).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(3).AecMaterial, False, eMeshDensity.DenseDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(25))
             Poly.AddPoint(Punkt(26))
             Poly.AddPoint(Punkt(30))
             Poly.AddPoint(Punkt(29))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.middle, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(1).AecMaterial, False, eMeshDensity.DefaultDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(14))
             Poly.AddPoint(Punkt(15))
             Poly.AddPoint(Punkt(17))
             Poly.AddPoint(Punkt(16))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.DefaultDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(20))
             Poly.AddPoint(Punkt(21))
             Poly.AddPoint(Punkt(23))
             Poly.AddPoint(Punkt(22))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.middle, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.DefaultDensity, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(9))
             Poly.AddPoint(Punkt(8))
             Poly.AddPoint(Punkt(15))
             Poly.AddPoint(Punkt(13))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.MeshDensity1, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(5))
             Poly.AddPoint(Punkt(10))
             Poly.AddPoint(Punkt(19))
             Poly.AddPoint(Punkt(20))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(5).AecMaterial, False, eMeshDensity.MeshDensity1, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(13))
             Poly.AddPoint(Punkt(14))
             Poly.AddPoint(Punkt(16))
             Poly.AddPoint(Punkt(18))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(4).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(4).AecMaterial, False, eMeshDensity.MeshDensity1, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(21))
             Poly.AddPoint(Punkt(19))
             Poly.AddPoint(Punkt(24))
             Poly.AddPoint(Punkt(23))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(4).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(4).AecMaterial, False, eMeshDensity.MeshDensity1, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(11))
             Poly.AddPoint(Punkt(25))
             Poly.AddPoint(Punkt(34))
             Poly.AddPoint(Punkt(33))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(7).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(7).AecMaterial, False, eMeshDensity.MeshDensity1, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(12))
             Poly.AddPoint(Punkt(28))
             Poly.AddPoint(Punkt(35))
             Poly.AddPoint(Punkt(36))
-            ThermView.CreateHeatArea(Poly, Auswahl_Material(7).AecMaterial, False, eMeshDensity.tenuous, False)
+            ThermView.CreateHeatArea(Poly, Auswahl_Material(7).AecMaterial, False, eMeshDensity.MeshDensity1, False)
 
 
             'Randbedingung halbieren
@@ -246,7 +246,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Punkt(22).
             Poly.AddPoint(Punkt(4))
             Poly.AddPoint(Punkt(17))
-            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
                                          RB_Innen_2_Farbe,
                                          RB_Innen_2_Text,
                                          RB_Innen_2_Psi_Temp,
@@ -257,7 +257,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(17))
             Poly.AddPoint(Punkt(18))
-            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
                                          RB_Innen_3_Farbe,
                                          RB_Innen_3_Text,
                                          RB_Innen_3_Psi_Temp,
@@ -269,7 +269,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(1))
             Poly.AddPoint(Punkt(22))
-            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
                                          RB_Innen_2_Farbe,
                                          RB_Innen_2_Text,
                                          RB_Innen_2_Psi_Temp,
@@ -280,7 +280,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(22))
             Poly.AddPoint(Punkt(24))
-            ThermView.CreateHeatBoundary(BoundaryType.inside, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Heated, Poly,
                                          RB_Innen_3_Farbe,
                                          RB_Innen_3_Text,
                                          RB_Innen_3_Psi_Temp,
@@ -294,7 +294,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(33))
             Poly.AddPoint(Punkt(34))
-            ThermView.CreateHeatBoundary(BoundaryType.free, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Unheated, Poly,
                                          RB_Unbeheizt_3_Farbe,
                                          RB_Unbeheizt_3_Text,
                                          RB_Unbeheizt_3_Psi_Temp,
@@ -306,7 +306,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(34))
             Poly.AddPoint(Punkt(29))
-            ThermView.CreateHeatBoundary(BoundaryType.free, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Unheated, Poly,
                                          RB_Unbeheizt_2_Farbe,
                                          RB_Unbeheizt_2_Text,
                                          RB_Unbeheizt_2_Psi_Temp,
@@ -318,7 +318,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(36))
             Poly.AddPoint(Punkt(35))
-            ThermView.CreateHeatBoundary(BoundaryType.free, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Unheated, Poly,
                                          RB_Unbeheizt_3_Farbe,
                                          RB_Unbeheizt_3_Text,
                                          RB_Unbeheizt_3_Psi_Temp,
@@ -329,7 +329,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly = New Poly2
             Poly.AddPoint(Punkt(35))
             Poly.AddPoint(Punkt(32))
-            ThermView.CreateHeatBoundary(BoundaryType.free, Poly,
+            ThermView.CreateHeatBoundary(BoundaryType.Unheated, Poly,
                                          RB_Unbeheizt_2_Farbe,
                                          RB_Unbeheizt_2_Text,
                                          RB_Unbeheizt_2_Psi_Temp,
@@ -347,9 +347,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' leaves CalculationType as the view created it.
             Select Case Art
                 Case 0, 1
-                    ThermView.CalculationType = eCalculationType.psiValue
+                    ThermView.CalculationType = eCalculationType.psiType
                 Case 2
-                    ThermView.CalculationType = eCalculationType.fRSI
+                    ThermView.CalculationType = eCalculationType.fType
                     'fRsi
             End Select
 

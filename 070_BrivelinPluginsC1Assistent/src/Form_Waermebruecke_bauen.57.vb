@@ -196,14 +196,14 @@ Partial Class Form_Waermebruecke_bauen
             Flaeche_1.AddPoint(Punkt(6))
             Flaeche_1.AddPoint(Punkt(9))
             Flaeche_1.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatArea(Flaeche_1, Material_1, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Flaeche_1, Material_1, False, eMeshDensity.Normal, False)
 
             Dim Flaeche_2 As New Poly2()
             Flaeche_2.AddPoint(Punkt(1))
             Flaeche_2.AddPoint(Punkt(2))
             Flaeche_2.AddPoint(Punkt(8))
             Flaeche_2.AddPoint(Punkt(5))
-            PsiDetail.CreateHeatArea(Flaeche_2, Material_2, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(Flaeche_2, Material_2, False, eMeshDensity.Coarse, False)
             Daemmung_einfuegen(PsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
             Dim Flaeche_3 As New Poly2()
@@ -211,7 +211,7 @@ Partial Class Form_Waermebruecke_bauen
             Flaeche_3.AddPoint(Punkt(8))
             Flaeche_3.AddPoint(Punkt(4))
             Flaeche_3.AddPoint(Punkt(9))
-            PsiDetail.CreateHeatArea(Flaeche_3, Material_3, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Flaeche_3, Material_3, False, eMeshDensity.Normal, False)
             ' Layer D2 gets one Daemmung_einfuegen call per half, split at its mid-depth
             ' points 7 and 10.
             Daemmung_einfuegen(PsiDetail, Punkt(8), Punkt(4), Punkt(10))
@@ -223,14 +223,14 @@ Partial Class Form_Waermebruecke_bauen
             Flaeche_4.AddPoint(Punkt(53))
             Flaeche_4.AddPoint(Punkt(54))
             Flaeche_4.AddPoint(Punkt(55))
-            PsiDetail.CreateHeatArea(Flaeche_4, Material_4, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Flaeche_4, Material_4, False, eMeshDensity.Fine, False)
 
             Dim Flaeche_5 As New Poly2()
             Flaeche_5.AddPoint(Punkt(20))
             Flaeche_5.AddPoint(Punkt(21))
             Flaeche_5.AddPoint(Punkt(22))
             Flaeche_5.AddPoint(Punkt(23))
-            PsiDetail.CreateHeatArea(Flaeche_5, Material_5, False, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Flaeche_5, Material_5, False, eMeshDensity.Fine, False)
 
             Dim Flaeche_6 As New Poly2()
             Flaeche_6.AddPoint(Punkt(30))
@@ -238,7 +238,7 @@ Partial Class Form_Waermebruecke_bauen
             ' This flag marks the lower masonry; x is the middle of layer D7.
             Flaeche_6.AddPoint(Punkt(32))
             Flaeche_6.AddPoint(Punkt(33))
-            PsiDetail.CreateHeatArea(Flaeche_6, Material_6, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Flaeche_6, Material_6, False, eMeshDensity.Normal, False)
             Daemmung_einfuegen(PsiDetail, Punkt(30), Punkt(33), Punkt(31))
 
             Dim Flaeche_7 As New Poly2()
@@ -247,7 +247,7 @@ Partial Class Form_Waermebruecke_bauen
             Flaeche_7.AddPoint(Punkt(55))
             Flaeche_7.AddPoint(Punkt(56))
             Dim Material_7 As IAECMaterial = Auswahl_Material(0).AecMaterial
-            PsiDetail.CreateHeatArea(Flaeche_7, Material_7, True, eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Flaeche_7, Material_7, True, eMeshDensity.Fine, False)
 
             ' The outside edge runs up the slab's outer face and chamfer, along the underside
             ' of layer D5, then up its outer face to the wall top.
@@ -266,7 +266,7 @@ Partial Class Form_Waermebruecke_bauen
             Rand_2.AddPoint(Punkt(55))
             Rand_2.AddPoint(Punkt(51))
             Rand_2.AddPoint(Punkt(50))
-            PsiDetail.CreateHeatBoundary(BoundaryType.earth, Rand_2, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Ground, Rand_2, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             ' Both inside edges meet at Punkt(1), the inner corner. The wall face and the
             ' floor top take separate settings, RB_Innen_2 and RB_Innen_3.
@@ -287,7 +287,7 @@ Partial Class Form_Waermebruecke_bauen
                 Case 0, 1
                     PsiDetail.CalculationType = eCalculationType.PsiValue
                 Case 2
-                    PsiDetail.CalculationType = eCalculationType.fRSI
+                    PsiDetail.CalculationType = eCalculationType.TemperatureFactor
             End Select
 
             ' Dimension chains are added only for psi-value runs: one up the outer wall face

@@ -53,7 +53,7 @@ Partial Public Class Form_Waermebruecke_bauen
             '#####################################################################################################################
             Dim pPoly2 As New CyMath.Geo2D.Poly2
             pPoly2.AddPoint(Punkt(1)) : pPoly2.AddPoint(Punkt(2)) : pPoly2.AddPoint(Punkt(8)) : pPoly2.AddPoint(Punkt(5))
-            View_Psi_Therm.CreateHeatArea(pPoly2, pAECMaterial_Estrich, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly2, pAECMaterial_Estrich, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             Call Daemmung_einfuegen(View_Psi_Therm, Punkt(1), Punkt(2), Punkt(5))
 
             '#####################################################################################################################
@@ -66,27 +66,27 @@ Partial Public Class Form_Waermebruecke_bauen
             '#####################################################################################################################
             Dim pPoly4 As New CyMath.Geo2D.Poly2
             pPoly4.AddPoint(Punkt(20)) : pPoly4.AddPoint(Punkt(21)) : pPoly4.AddPoint(Punkt(22)) : pPoly4.AddPoint(Punkt(23))
-            View_Psi_Therm.CreateHeatArea(pPoly4, pAECMaterial_Mauerwerk_YTONG, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly4, pAECMaterial_Mauerwerk_YTONG, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             '#####################################################################################################################
             Dim pPoly5 As New CyMath.Geo2D.Poly2
             pPoly5.AddPoint(Punkt(30)) : pPoly5.AddPoint(Punkt(31)) : pPoly5.AddPoint(Punkt(32)) : pPoly5.AddPoint(Punkt(33))
-            View_Psi_Therm.CreateHeatArea(pPoly5, pAECMaterial_Putz, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            View_Psi_Therm.CreateHeatArea(pPoly5, pAECMaterial_Putz, False, PlugIns.PsiTherm.eMeshDensity.Special, False)
 
             '#####################################################################################################################
             Dim pPoly6 As New CyMath.Geo2D.Poly2
             pPoly6.AddPoint(Punkt(40)) : pPoly6.AddPoint(Punkt(41)) : pPoly6.AddPoint(Punkt(42)) : pPoly6.AddPoint(Punkt(43))
-            View_Psi_Therm.CreateHeatArea(pPoly6, pAECMaterial_Mauerwerk_YTONG_WM, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly6, pAECMaterial_Mauerwerk_YTONG_WM, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             '#####################################################################################################################
             Dim pPoly7 As New CyMath.Geo2D.Poly2
             pPoly7.AddPoint(Punkt(100)) : pPoly7.AddPoint(Punkt(101)) : pPoly7.AddPoint(Punkt(102)) : pPoly7.AddPoint(Punkt(103))
-            View_Psi_Therm.CreateHeatArea(pPoly7, pAECMaterial_Stahlbeton, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            View_Psi_Therm.CreateHeatArea(pPoly7, pAECMaterial_Stahlbeton, False, PlugIns.PsiTherm.eMeshDensity.Special, False)
 
             '#####################################################################################################################
             Dim pPoly8 As New CyMath.Geo2D.Poly2
             pPoly8.AddPoint(Punkt(140)) : pPoly8.AddPoint(Punkt(141)) : pPoly8.AddPoint(Punkt(142)) : pPoly8.AddPoint(Punkt(143))
-            View_Psi_Therm.CreateHeatArea(pPoly8, pAECMaterial_Mauerwerk_YTONG_WM, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly8, pAECMaterial_Mauerwerk_YTONG_WM, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             '#####################################################################################################################
             Dim pPoly9 As New CyMath.Geo2D.Poly2
@@ -96,28 +96,28 @@ Partial Public Class Form_Waermebruecke_bauen
             '#####################################################################################################################
             Dim pPoly10 As New CyMath.Geo2D.Poly2
             pPoly10.AddPoint(Punkt(120)) : pPoly10.AddPoint(Punkt(121)) : pPoly10.AddPoint(Punkt(122)) : pPoly10.AddPoint(Punkt(123))
-            View_Psi_Therm.CreateHeatArea(pPoly10, pAECMaterial_Beton, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly10, pAECMaterial_Beton, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             Call Daemmung_einfuegen(View_Psi_Therm, Punkt(120), Punkt(123), Punkt(121))
 
             '#####################################################################################################################
             Dim pPoly11 As New CyMath.Geo2D.Poly2
             pPoly11.AddPoint(Punkt(110)) : pPoly11.AddPoint(Punkt(111)) : pPoly11.AddPoint(Punkt(112)) : pPoly11.AddPoint(Punkt(113))
-            View_Psi_Therm.CreateHeatArea(pPoly11, pAECMaterial_Hohlraum, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly11, pAECMaterial_Hohlraum, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             '#####################################################################################################################
             Dim pPoly12 As New CyMath.Geo2D.Poly2
             pPoly12.AddPoint(Punkt(60)) : pPoly12.AddPoint(Punkt(61)) : pPoly12.AddPoint(Punkt(62)) : pPoly12.AddPoint(Punkt(63))
-            View_Psi_Therm.CreateHeatArea(pPoly12, pAECMaterial_Mauerwerk_YTONG, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly12, pAECMaterial_Mauerwerk_YTONG, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             '#####################################################################################################################
             Dim pPoly13 As New CyMath.Geo2D.Poly2
             pPoly13.AddPoint(Punkt(70)) : pPoly13.AddPoint(Punkt(71)) : pPoly13.AddPoint(Punkt(72)) : pPoly13.AddPoint(Punkt(73))
-            View_Psi_Therm.CreateHeatArea(pPoly13, pAECMaterial_Decke_YTONG, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            View_Psi_Therm.CreateHeatArea(pPoly13, pAECMaterial_Decke_YTONG, False, PlugIns.PsiTherm.eMeshDensity.Special, False)
 
             '#####################################################################################################################
             Dim pPoly14 As New CyMath.Geo2D.Poly2
             pPoly14.AddPoint(Punkt(80)) : pPoly14.AddPoint(Punkt(81)) : pPoly14.AddPoint(Punkt(82)) : pPoly14.AddPoint(Punkt(83))
-            View_Psi_Therm.CreateHeatArea(pPoly14, pAECMaterial_Mauerwerk_YTONG_WM, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            View_Psi_Therm.CreateHeatArea(pPoly14, pAECMaterial_Mauerwerk_YTONG_WM, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             '#####################################################################################################################
             Dim pPoly15 As New CyMath.Geo2D.Poly2
@@ -125,7 +125,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' This is the only heat area created with the third argument True. It reads selector
             ' 0, which the 1 To Anzahl_Material loop in Detail_1010051_Setzen does not touch.
             Dim pAECMaterial_Affen As Torvolio.CaltaRa.Materials.IAECMaterial = Auswahl_Material(0).AecMaterial
-            View_Psi_Therm.CreateHeatArea(pPoly15, pAECMaterial_Affen, True, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            View_Psi_Therm.CreateHeatArea(pPoly15, pAECMaterial_Affen, True, PlugIns.PsiTherm.eMeshDensity.Special, False)
 
             '############# Wärmeübergang einfügen #############################
             'Aussenrand 1 ###################################################
@@ -133,7 +133,7 @@ Partial Public Class Form_Waermebruecke_bauen
             pPoly16.AddPoint(Punkt(82)) : pPoly16.AddPoint(Punkt(42))
             ' This is the only outer boundary: the outer wall face from the bottom of the lower
             ' wall (82) up to the top of the upper wall (42).
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, pPoly16, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineSimple, pPoly16, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Innenrand 2 ####################################################
             Dim pPoly17 As New CyMath.Geo2D.Poly2
@@ -141,19 +141,19 @@ Partial Public Class Form_Waermebruecke_bauen
             ' floor top (1 to 3), the ceiling underside (103 to 60) and the lower wall inner face
             ' (60 to 63). Moving points 1, 3, 23, 60, 63 or 103 moves these boundaries.
             pPoly17.AddPoint(Punkt(23)) : pPoly17.AddPoint(Punkt(1))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly17, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim pPoly18 As New CyMath.Geo2D.Poly2
             pPoly18.AddPoint(Punkt(1)) : pPoly18.AddPoint(Punkt(3))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly18, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim pPoly19 As New CyMath.Geo2D.Poly2
             pPoly19.AddPoint(Punkt(103)) : pPoly19.AddPoint(Punkt(60))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly19, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim pPoly20 As New CyMath.Geo2D.Poly2
             pPoly20.AddPoint(Punkt(60)) : pPoly20.AddPoint(Punkt(63))
-            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, pPoly20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            View_Psi_Therm.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.beLineIn, pPoly20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             '############# Bezugslinien ########################################################################################
             Dim P1_Bezugslinie_U1 As CyMath.Vector2 = Punkt(200) : Dim P2_Bezugslinie_U1 As CyMath.Vector2 = Punkt(201)
@@ -167,8 +167,8 @@ Partial Public Class Form_Waermebruecke_bauen
 
             '############# Vorbereitung Ergebnis ##############################################################################
             Select Case Auswahl_Berechnungsart
-                Case 0, 1 : View_Psi_Therm.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
-                Case 2 : View_Psi_Therm.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                Case 0, 1 : View_Psi_Therm.CalculationType = PlugIns.PsiTherm.eCalculationType.LinearCalculation
+                Case 2 : View_Psi_Therm.CalculationType = PlugIns.PsiTherm.eCalculationType.UValueAndLinearCalculation
             End Select
 
             ' Dimension chains are added only for the linear calculation types 0 and 1, not for

@@ -58,7 +58,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Estrich.AddPoint(Punkt(2))
 			Estrich.AddPoint(Punkt(8))
 			Estrich.AddPoint(Punkt(5))
-			newdetail.CreateHeatArea(Estrich, Material_Gipskarton, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(Estrich, Material_Gipskarton, False, eMeshDensity.eMeshDensity_Normal)
 			Daemmung_einfuegen(newdetail, Punkt(1), Punkt(2), Punkt(5))
 
 			Dim Decke_YTONG As New Geo2D.Poly2
@@ -75,35 +75,35 @@ Partial Public Class Form_Waermebruecke_bauen
 			Putz_aussen_EPE.AddPoint(Punkt(21))
 			Putz_aussen_EPE.AddPoint(Punkt(22))
 			Putz_aussen_EPE.AddPoint(Punkt(23))
-			newdetail.CreateHeatArea(Putz_aussen_EPE, Material_Ziegel_21, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(Putz_aussen_EPE, Material_Ziegel_21, False, eMeshDensity.eMeshDensity_Normal)
 
 			Dim EPS_Daemmung_aussen As New Geo2D.Poly2
 			EPS_Daemmung_aussen.AddPoint(Punkt(30))
 			EPS_Daemmung_aussen.AddPoint(Punkt(31))
 			EPS_Daemmung_aussen.AddPoint(Punkt(32))
 			EPS_Daemmung_aussen.AddPoint(Punkt(33))
-			newdetail.CreateHeatArea(EPS_Daemmung_aussen, Material_Ziegel_25, False, eMeshDensity.tenuous)
+			newdetail.CreateHeatArea(EPS_Daemmung_aussen, Material_Ziegel_25, False, eMeshDensity.eMeshDensity_Fine)
 
 			Dim Ziegel_21_Wand As New Geo2D.Poly2
 			Ziegel_21_Wand.AddPoint(Punkt(40))
 			Ziegel_21_Wand.AddPoint(Punkt(41))
 			Ziegel_21_Wand.AddPoint(Punkt(42))
 			Ziegel_21_Wand.AddPoint(Punkt(43))
-			newdetail.CreateHeatArea(Ziegel_21_Wand, Material_ETICS_Putz, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(Ziegel_21_Wand, Material_ETICS_Putz, False, eMeshDensity.eMeshDensity_Normal)
 
 			Dim Ziegel_25_Wand As New Geo2D.Poly2
 			Ziegel_25_Wand.AddPoint(Punkt(100))
 			Ziegel_25_Wand.AddPoint(Punkt(101))
 			Ziegel_25_Wand.AddPoint(Punkt(102))
 			Ziegel_25_Wand.AddPoint(Punkt(103))
-			newdetail.CreateHeatArea(Ziegel_25_Wand, Material_EPS_Daemmung, False, eMeshDensity.tenuous)
+			newdetail.CreateHeatArea(Ziegel_25_Wand, Material_EPS_Daemmung, False, eMeshDensity.eMeshDensity_Fine)
 
 			Dim Ziegel_21_Daemmung As New Geo2D.Poly2
 			Ziegel_21_Daemmung.AddPoint(Punkt(140))
 			Ziegel_21_Daemmung.AddPoint(Punkt(141))
 			Ziegel_21_Daemmung.AddPoint(Punkt(142))
 			Ziegel_21_Daemmung.AddPoint(Punkt(143))
-			newdetail.CreateHeatArea(Ziegel_21_Daemmung, Material_ETICS_Putz, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(Ziegel_21_Daemmung, Material_ETICS_Putz, False, eMeshDensity.eMeshDensity_Normal)
 
 			Dim Ziegel_25_Daemmung As New Geo2D.Poly2
 			Ziegel_25_Daemmung.AddPoint(Punkt(130))
@@ -117,7 +117,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Output_Putz_innen.AddPoint(Punkt(121))
 			Output_Putz_innen.AddPoint(Punkt(122))
 			Output_Putz_innen.AddPoint(Punkt(123))
-			newdetail.CreateHeatArea(Output_Putz_innen, Material_Mauerwerk_aussen, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(Output_Putz_innen, Material_Mauerwerk_aussen, False, eMeshDensity.eMeshDensity_Normal)
 			Daemmung_einfuegen(newdetail, Punkt(120), Punkt(123), Punkt(121))
 
 			Dim Stahlbetonstuetze As New Geo2D.Poly2
@@ -125,28 +125,28 @@ Partial Public Class Form_Waermebruecke_bauen
 			Stahlbetonstuetze.AddPoint(Punkt(111))
 			Stahlbetonstuetze.AddPoint(Punkt(112))
 			Stahlbetonstuetze.AddPoint(Punkt(113))
-			newdetail.CreateHeatArea(Stahlbetonstuetze, Material_PUR_Hartschaumplatten, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(Stahlbetonstuetze, Material_PUR_Hartschaumplatten, False, eMeshDensity.eMeshDensity_Normal)
 
 			Dim ETICS_Putz_innen As New Geo2D.Poly2
 			ETICS_Putz_innen.AddPoint(Punkt(60))
 			ETICS_Putz_innen.AddPoint(Punkt(61))
 			ETICS_Putz_innen.AddPoint(Punkt(62))
 			ETICS_Putz_innen.AddPoint(Punkt(63))
-			newdetail.CreateHeatArea(ETICS_Putz_innen, Material_Ziegel_21, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(ETICS_Putz_innen, Material_Ziegel_21, False, eMeshDensity.eMeshDensity_Normal)
 
 			Dim Ziegel_21_Putz As New Geo2D.Poly2
 			Ziegel_21_Putz.AddPoint(Punkt(70))
 			Ziegel_21_Putz.AddPoint(Punkt(71))
 			Ziegel_21_Putz.AddPoint(Punkt(72))
 			Ziegel_21_Putz.AddPoint(Punkt(73))
-			newdetail.CreateHeatArea(Ziegel_21_Putz, Material_Mauerwerk_Ziegel, False, eMeshDensity.tenuous)
+			newdetail.CreateHeatArea(Ziegel_21_Putz, Material_Mauerwerk_Ziegel, False, eMeshDensity.eMeshDensity_Fine)
 
 			Dim Deckenputz As New Geo2D.Poly2
 			Deckenputz.AddPoint(Punkt(80))
 			Deckenputz.AddPoint(Punkt(81))
 			Deckenputz.AddPoint(Punkt(82))
 			Deckenputz.AddPoint(Punkt(83))
-			newdetail.CreateHeatArea(Deckenputz, Material_ETICS_Putz, False, eMeshDensity.middle)
+			newdetail.CreateHeatArea(Deckenputz, Material_ETICS_Putz, False, eMeshDensity.eMeshDensity_Normal)
 
 			Dim Beton As New Geo2D.Poly2
 			Beton.AddPoint(Punkt(150))
@@ -156,12 +156,12 @@ Partial Public Class Form_Waermebruecke_bauen
 			' Selector 0 supplies the material of the outer block; selectors 1 to 8 feed the other
 			' areas.
 			Dim auto_material As IAECMaterial = Auswahl_Material(0).AecMaterial
-			newdetail.CreateHeatArea(Beton, auto_material, True, eMeshDensity.tenuous)
+			newdetail.CreateHeatArea(Beton, auto_material, True, eMeshDensity.eMeshDensity_Fine)
 
 			Dim LE_aussen As New Geo2D.Poly2
 			LE_aussen.AddPoint(Punkt(82))
 			LE_aussen.AddPoint(Punkt(42))
-			newdetail.CreateHeatBoundary(BoundaryType.outside, LE_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeAussen, LE_aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text,
 										 RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
 			' The heated boundary runs down the inner wall face to the origin, then along the top
@@ -169,13 +169,13 @@ Partial Public Class Form_Waermebruecke_bauen
 			Dim LE_beheizt1 As New Geo2D.Poly2
 			LE_beheizt1.AddPoint(Punkt(23))
 			LE_beheizt1.AddPoint(Punkt(1))
-			newdetail.CreateHeatBoundary(BoundaryType.inside, LE_beheizt1, RB_Innen_2_Farbe, RB_Innen_2_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeBeheizt, LE_beheizt1, RB_Innen_2_Farbe, RB_Innen_2_Text,
 										 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			Dim LE_beheizt2 As New Geo2D.Poly2
 			LE_beheizt2.AddPoint(Punkt(1))
 			LE_beheizt2.AddPoint(Punkt(3))
-			newdetail.CreateHeatBoundary(BoundaryType.inside, LE_beheizt2, RB_Innen_2_Farbe, RB_Innen_2_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeBeheizt, LE_beheizt2, RB_Innen_2_Farbe, RB_Innen_2_Text,
 										 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 			' The slab underside and the inner face of the lower wall take different unheated
@@ -183,13 +183,13 @@ Partial Public Class Form_Waermebruecke_bauen
 			Dim LE_unbeheizt1 As New Geo2D.Poly2
 			LE_unbeheizt1.AddPoint(Punkt(103))
 			LE_unbeheizt1.AddPoint(Punkt(60))
-			newdetail.CreateHeatBoundary(BoundaryType.free, LE_unbeheizt1, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeUnbeheizt, LE_unbeheizt1, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text,
 										 RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
 
 			Dim LE_unbeheizt2 As New Geo2D.Poly2
 			LE_unbeheizt2.AddPoint(Punkt(60))
 			LE_unbeheizt2.AddPoint(Punkt(63))
-			newdetail.CreateHeatBoundary(BoundaryType.free, LE_unbeheizt2, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text,
+			newdetail.CreateHeatBoundary(BoundaryType.eBoundaryTypeUnbeheizt, LE_unbeheizt2, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text,
 										 RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
 
 
@@ -204,10 +204,10 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			Select Case Nummer
 				Case Is = 0, Is = 1 'Wärmestrom
-					newdetail.CalculationType = eCalculationType.psiValue
+					newdetail.CalculationType = eCalculationType.eTypeHeatFlow
 
 				Case Is = 2 '2D
-					newdetail.CalculationType = eCalculationType.fRSI
+					newdetail.CalculationType = eCalculationType.eTypeHeatFlowVDI
 			End Select
 
 			If Nummer = 0 Or Nummer = 1 Then

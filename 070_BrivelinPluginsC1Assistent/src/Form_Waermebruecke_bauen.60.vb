@@ -55,7 +55,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyEstrich.AddPoint(Punkt(6))
             MyEstrich.AddPoint(Punkt(9))
             MyEstrich.AddPoint(Punkt(3))
-            neueWaermebrueckenView.CreateHeatArea(MyEstrich, Luft, False, eMeshDensity.middle, False)
+            neueWaermebrueckenView.CreateHeatArea(MyEstrich, Luft, False, eMeshDensity.Medium, False)
 
             ' Beton-Estrich
             Dim MyBeton_Estrich As New Poly2
@@ -63,7 +63,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyBeton_Estrich.AddPoint(Punkt(2))
             MyBeton_Estrich.AddPoint(Punkt(8))
             MyBeton_Estrich.AddPoint(Punkt(5))
-            neueWaermebrueckenView.CreateHeatArea(MyBeton_Estrich, Estrich, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyBeton_Estrich, Estrich, False, eMeshDensity.Small, False)
             Daemmung_einfuegen(neueWaermebrueckenView, Punkt(1), Punkt(2), Punkt(5))
 
             ' Estrich-Rand
@@ -72,7 +72,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyEstrich_Rand.AddPoint(Punkt(8))
             MyEstrich_Rand.AddPoint(Punkt(4))
             MyEstrich_Rand.AddPoint(Punkt(9))
-            neueWaermebrueckenView.CreateHeatArea(MyEstrich_Rand, Beton, False, eMeshDensity.middle, False)
+            neueWaermebrueckenView.CreateHeatArea(MyEstrich_Rand, Beton, False, eMeshDensity.Medium, False)
 
             ' Daemmung
             Daemmung_einfuegen(neueWaermebrueckenView, Punkt(8), Punkt(4), Punkt(10))
@@ -86,7 +86,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyBeton.AddPoint(Punkt(22))
             MyBeton.AddPoint(Punkt(23))
 
-            neueWaermebrueckenView.CreateHeatArea(MyBeton, Beton_Rechteck, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyBeton, Beton_Rechteck, False, eMeshDensity.Small, False)
 
             ' Stahl
             Dim MyStahl As New Poly2
@@ -96,7 +96,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyStahl.AddPoint(Punkt(32))
             MyStahl.AddPoint(Punkt(33))
 
-            neueWaermebrueckenView.CreateHeatArea(MyStahl, Beton_Stahl_Sonder, False, eMeshDensity.gross, False)
+            neueWaermebrueckenView.CreateHeatArea(MyStahl, Beton_Stahl_Sonder, False, eMeshDensity.Large, False)
 
             ' Beton-Rand 
             Dim MyBeton_Rand As New Poly2
@@ -106,7 +106,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyBeton_Rand.AddPoint(Punkt(42))
             MyBeton_Rand.AddPoint(Punkt(43))
 
-            neueWaermebrueckenView.CreateHeatArea(MyBeton_Rand, Beton_Rechteck_oben, False, eMeshDensity.middle, False)
+            neueWaermebrueckenView.CreateHeatArea(MyBeton_Rand, Beton_Rechteck_oben, False, eMeshDensity.Medium, False)
 
             Daemmung_einfuegen(neueWaermebrueckenView, Punkt(40), Punkt(43), Punkt(41))
 
@@ -118,7 +118,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyPutz.AddPoint(Punkt(52))
             MyPutz.AddPoint(Punkt(53))
 
-            neueWaermebrueckenView.CreateHeatArea(MyPutz, Putz, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyPutz, Putz, False, eMeshDensity.Small, False)
 
             ' Mauerwerk
             Dim MyMauer As New Poly2
@@ -128,7 +128,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyMauer.AddPoint(Punkt(102))
             MyMauer.AddPoint(Punkt(103))
 
-            neueWaermebrueckenView.CreateHeatArea(MyMauer, Daemmung, False, eMeshDensity.gross, False)
+            neueWaermebrueckenView.CreateHeatArea(MyMauer, Daemmung, False, eMeshDensity.Large, False)
 
             ' Mauerwerk
             Dim MyMauer2 As New Poly2
@@ -138,7 +138,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyMauer2.AddPoint(Punkt(142))
             MyMauer2.AddPoint(Punkt(143))
 
-            neueWaermebrueckenView.CreateHeatArea(MyMauer2, Putz, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyMauer2, Putz, False, eMeshDensity.Small, False)
 
             ' Beton
             Dim MyBeton2 As New Poly2
@@ -148,7 +148,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyBeton2.AddPoint(Punkt(132))
             MyBeton2.AddPoint(Punkt(133))
 
-            neueWaermebrueckenView.CreateHeatArea(MyBeton2, Beton_Stahl_Sonder, False, eMeshDensity.middle, False)
+            neueWaermebrueckenView.CreateHeatArea(MyBeton2, Beton_Stahl_Sonder, False, eMeshDensity.Medium, False)
 
             ' Beton-Rand
             Dim MyBeton_Rand2 As New Poly2
@@ -158,7 +158,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyBeton_Rand2.AddPoint(Punkt(122))
             MyBeton_Rand2.AddPoint(Punkt(123))
 
-            neueWaermebrueckenView.CreateHeatArea(MyBeton_Rand2, Betondecke, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyBeton_Rand2, Betondecke, False, eMeshDensity.Small, False)
 
             Daemmung_einfuegen(neueWaermebrueckenView, Punkt(120), Punkt(123), Punkt(121))
 
@@ -170,7 +170,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyDachdeckung.AddPoint(Punkt(112))
             MyDachdeckung.AddPoint(Punkt(113))
 
-            neueWaermebrueckenView.CreateHeatArea(MyDachdeckung, Mauer_Putz, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyDachdeckung, Mauer_Putz, False, eMeshDensity.Small, False)
 
             ' Stahl-Betondecke oben
             Dim MyBetondecke As New Poly2
@@ -180,7 +180,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyBetondecke.AddPoint(Punkt(62))
             MyBetondecke.AddPoint(Punkt(63))
 
-            neueWaermebrueckenView.CreateHeatArea(MyBetondecke, Beton_Rechteck, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyBetondecke, Beton_Rechteck, False, eMeshDensity.Small, False)
 
             ' Stahlbeton-Mauerwerk unten
             Dim MyStahlbeton_Mauerwerk As New Poly2
@@ -190,7 +190,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyStahlbeton_Mauerwerk.AddPoint(Punkt(72))
             MyStahlbeton_Mauerwerk.AddPoint(Punkt(73))
 
-            neueWaermebrueckenView.CreateHeatArea(MyStahlbeton_Mauerwerk, Mauer, False, eMeshDensity.gross, False)
+            neueWaermebrueckenView.CreateHeatArea(MyStahlbeton_Mauerwerk, Mauer, False, eMeshDensity.Large, False)
 
             ' Stahlbeton-Mauerwerk 2
             Dim MyStahlbeton_Mauerwerk2 As New Poly2
@@ -200,7 +200,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyStahlbeton_Mauerwerk2.AddPoint(Punkt(82))
             MyStahlbeton_Mauerwerk2.AddPoint(Punkt(83))
 
-            neueWaermebrueckenView.CreateHeatArea(MyStahlbeton_Mauerwerk2, Putz, False, eMeshDensity.tenuous, False)
+            neueWaermebrueckenView.CreateHeatArea(MyStahlbeton_Mauerwerk2, Putz, False, eMeshDensity.Small, False)
 
             ' Luft
             Dim MyLuft As New Poly2
@@ -215,7 +215,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim myLuftmaterial As IAECMaterial = Auswahl_Material(0).AecMaterial
 
             ' This is the only area created with True as its third argument.
-            neueWaermebrueckenView.CreateHeatArea(MyLuft, myLuftmaterial, True, eMeshDensity.gross, False)
+            neueWaermebrueckenView.CreateHeatArea(MyLuft, myLuftmaterial, True, eMeshDensity.Large, False)
 
             ' Randbedingungen
             Dim MyRandbedingungen_Aussen_1 As New Poly2
@@ -225,7 +225,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Aussen_1.AddPoint(Punkt(82))
             MyRandbedingungen_Aussen_1.AddPoint(Punkt(52))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.outside, MyRandbedingungen_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Außen, MyRandbedingungen_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' Randbedingungen Innen_2 
             Dim MyRandbedingungen_Innen_2 As New Poly2
@@ -235,7 +235,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_2.AddPoint(Punkt(23))
             MyRandbedingungen_Innen_2.AddPoint(Punkt(1))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Randbedingungen Innen_3 
             Dim MyRandbedingungen_Innen_3 As New Poly2
@@ -243,7 +243,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_3.AddPoint(Punkt(1))
             MyRandbedingungen_Innen_3.AddPoint(Punkt(3))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Randbedingungen Innen_4 
             Dim MyRandbedingungen_Innen_4 As New Poly2
@@ -251,7 +251,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_4.AddPoint(Punkt(103))
             MyRandbedingungen_Innen_4.AddPoint(Punkt(60))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Randbedingungen Innen_5 
             Dim MyRandbedingungen_Innen_5 As New Poly2
@@ -259,7 +259,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MyRandbedingungen_Innen_5.AddPoint(Punkt(60))
             MyRandbedingungen_Innen_5.AddPoint(Punkt(63))
 
-            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.inside, MyRandbedingungen_Innen_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            neueWaermebrueckenView.CreateHeatBoundary(BoundaryType.Innen, MyRandbedingungen_Innen_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' k-Werte
             neueWaermebrueckenView.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)   ' Betondecke
@@ -271,9 +271,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
                 ' Any other value leaves the calculation type as CreatePsiThermView set it.
                 Case 0, 1
-                    neueWaermebrueckenView.CalculationType = eCalculationType.psiValue
+                    neueWaermebrueckenView.CalculationType = eCalculationType.T2D
                 Case 2
-                    neueWaermebrueckenView.CalculationType = eCalculationType.fRSI
+                    neueWaermebrueckenView.CalculationType = eCalculationType.Psi
             End Select
 
             ' Massketten

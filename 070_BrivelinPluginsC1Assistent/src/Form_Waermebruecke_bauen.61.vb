@@ -76,7 +76,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_1.AddPoint(Punkt(6))
             Kontour_1.AddPoint(Punkt(9))
             Kontour_1.AddPoint(Punkt(3))
-            aDetail.CreateHeatArea(Kontour_1, Mat_2, False, eMeshDensity.middle, False)
+            aDetail.CreateHeatArea(Kontour_1, Mat_2, False, eMeshDensity.mdMeshDensity_Medium, False)
 
             'Luftraum hinter TMR Isolierung
             Dim Kontour_2 As New Geo2D.Poly2
@@ -84,7 +84,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_2.AddPoint(Punkt(2))
             Kontour_2.AddPoint(Punkt(8))
             Kontour_2.AddPoint(Punkt(5))
-            aDetail.CreateHeatArea(Kontour_2, Mat_3, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_2, Mat_3, False, eMeshDensity.mdMeshDensity_Coarse, False)
             Daemmung_einfuegen(aDetail, Punkt(1), Punkt(2), Punkt(5))
 
             'Putz
@@ -93,7 +93,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_3.AddPoint(Punkt(8))
             Kontour_3.AddPoint(Punkt(4))
             Kontour_3.AddPoint(Punkt(9))
-            aDetail.CreateHeatArea(Kontour_3, Mat_4, False, eMeshDensity.middle, False)
+            aDetail.CreateHeatArea(Kontour_3, Mat_4, False, eMeshDensity.mdMeshDensity_Medium, False)
             Daemmung_einfuegen(aDetail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(aDetail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -103,7 +103,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_6.AddPoint(Punkt(21))
             Kontour_6.AddPoint(Punkt(22))
             Kontour_6.AddPoint(Punkt(23))
-            aDetail.CreateHeatArea(Kontour_6, Mat_9, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_6, Mat_9, False, eMeshDensity.mdMeshDensity_Coarse, False)
 
             'Polierte Aluminiumbleche
             Dim Kontour_7 As New Geo2D.Poly2
@@ -111,7 +111,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_7.AddPoint(Punkt(31))
             Kontour_7.AddPoint(Punkt(32))
             Kontour_7.AddPoint(Punkt(33))
-            aDetail.CreateHeatArea(Kontour_7, Mat_11, False, eMeshDensity.tenuous, False)
+            aDetail.CreateHeatArea(Kontour_7, Mat_11, False, eMeshDensity.mdMeshDensity_Fine, False)
 
             'Stahlbetonstütze
             Dim Kontour_9 As New Geo2D.Poly2
@@ -119,7 +119,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_9.AddPoint(Punkt(41))
             Kontour_9.AddPoint(Punkt(42))
             Kontour_9.AddPoint(Punkt(43))
-            aDetail.CreateHeatArea(Kontour_9, Mat_13, False, eMeshDensity.middle, False)
+            aDetail.CreateHeatArea(Kontour_9, Mat_13, False, eMeshDensity.mdMeshDensity_Medium, False)
             Daemmung_einfuegen(aDetail, Punkt(40), Punkt(43), Punkt(41))
 
             'Bimsbeton Deckenplatte
@@ -128,7 +128,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_11.AddPoint(Punkt(51))
             Kontour_11.AddPoint(Punkt(52))
             Kontour_11.AddPoint(Punkt(53))
-            aDetail.CreateHeatArea(Kontour_11, Mat_14, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_11, Mat_14, False, eMeshDensity.mdMeshDensity_Coarse, False)
 
             'YTONG Wand Mauerwerk3
             Dim Kontour_17 As New Geo2D.Poly2
@@ -136,7 +136,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_17.AddPoint(Punkt(101))
             Kontour_17.AddPoint(Punkt(102))
             Kontour_17.AddPoint(Punkt(103))
-            aDetail.CreateHeatArea(Kontour_17, Mat_8, False, eMeshDensity.tenuous, False)
+            aDetail.CreateHeatArea(Kontour_17, Mat_8, False, eMeshDensity.mdMeshDensity_Fine, False)
 
             'Bimsbeton Deckenplatte
             Dim Kontour_3_20A As New Geo2D.Poly2
@@ -144,7 +144,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_3_20A.AddPoint(Punkt(141))
             Kontour_3_20A.AddPoint(Punkt(142))
             Kontour_3_20A.AddPoint(Punkt(143))
-            aDetail.CreateHeatArea(Kontour_3_20A, Mat_14, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_3_20A, Mat_14, False, eMeshDensity.mdMeshDensity_Coarse, False)
 
             'YTONG Wand Mauerwerk3
             Dim Kontour_13_20B As New Geo2D.Poly2
@@ -152,7 +152,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_13_20B.AddPoint(Punkt(131))
             Kontour_13_20B.AddPoint(Punkt(132))
             Kontour_13_20B.AddPoint(Punkt(133))
-            aDetail.CreateHeatArea(Kontour_13_20B, Mat_11, False, eMeshDensity.middle, False)
+            aDetail.CreateHeatArea(Kontour_13_20B, Mat_11, False, eMeshDensity.mdMeshDensity_Medium, False)
 
             'YTONG Deckenelement
             Dim Kontour_23_20 As New Geo2D.Poly2
@@ -160,7 +160,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_23_20.AddPoint(Punkt(121))
             Kontour_23_20.AddPoint(Punkt(122))
             Kontour_23_20.AddPoint(Punkt(123))
-            aDetail.CreateHeatArea(Kontour_23_20, Mat_5, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_23_20, Mat_5, False, eMeshDensity.mdMeshDensity_Coarse, False)
             Daemmung_einfuegen(aDetail, Punkt(120), Punkt(123), Punkt(121))
 
             'Mineralwolle unbeheizt
@@ -169,7 +169,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_21_20.AddPoint(Punkt(111))
             Kontour_21_20.AddPoint(Punkt(112))
             Kontour_21_20.AddPoint(Punkt(113))
-            aDetail.CreateHeatArea(Kontour_21_20, Mat_17, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_21_20, Mat_17, False, eMeshDensity.mdMeshDensity_Coarse, False)
 
             'Putz
             Dim Kontour_3_10 As New Geo2D.Poly2
@@ -177,7 +177,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_3_10.AddPoint(Punkt(61))
             Kontour_3_10.AddPoint(Punkt(62))
             Kontour_3_10.AddPoint(Punkt(63))
-            aDetail.CreateHeatArea(Kontour_3_10, Mat_9, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_3_10, Mat_9, False, eMeshDensity.mdMeshDensity_Coarse, False)
 
             'YTONG Wand Mauerwerk3
             Dim Kontour_13_10_1 As New Geo2D.Poly2
@@ -185,7 +185,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_13_10_1.AddPoint(Punkt(71))
             Kontour_13_10_1.AddPoint(Punkt(72))
             Kontour_13_10_1.AddPoint(Punkt(73))
-            aDetail.CreateHeatArea(Kontour_13_10_1, Mat_15, False, eMeshDensity.tenuous, False)
+            aDetail.CreateHeatArea(Kontour_13_10_1, Mat_15, False, eMeshDensity.mdMeshDensity_Fine, False)
 
             'YTONG Wand Mauerwerk3
             Dim Kontour_13_10_2 As New Geo2D.Poly2
@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_13_10_2.AddPoint(Punkt(81))
             Kontour_13_10_2.AddPoint(Punkt(82))
             Kontour_13_10_2.AddPoint(Punkt(83))
-            aDetail.CreateHeatArea(Kontour_13_10_2, Mat_14, False, eMeshDensity.gross, False)
+            aDetail.CreateHeatArea(Kontour_13_10_2, Mat_14, False, eMeshDensity.mdMeshDensity_Coarse, False)
 
             'Stahlbetonstütze
             Dim Kontour_ENG_150 As New Geo2D.Poly2
@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Kontour_ENG_150.AddPoint(Punkt(152))
             Kontour_ENG_150.AddPoint(Punkt(153))
             Dim Mat150 As IAECMaterial = Auswahl_Material(0).AecMaterial
-            aDetail.CreateHeatArea(Kontour_ENG_150, Mat150, True, eMeshDensity.tenuous, False)
+            aDetail.CreateHeatArea(Kontour_ENG_150, Mat150, True, eMeshDensity.mdMeshDensity_Fine, False)
 
             'Randbedingungen
             'Aussen 1 (TMR Platte bzw. Fensterblech)
@@ -211,7 +211,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' bottom of the lower part to the top.
             Randbed_11.AddPoint(Punkt(82))
             Randbed_11.AddPoint(Punkt(52))
-            aDetail.CreateHeatBoundary(BoundaryType.outside, Randbed_11, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.btOutside1, Randbed_11, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Innen 2 (beheizt)
             Dim Randbed_2 As New Geo2D.Poly2
@@ -219,25 +219,25 @@ Partial Public Class Form_Waermebruecke_bauen
             ' forming one continuous inside edge.
             Randbed_2.AddPoint(Punkt(23))
             Randbed_2.AddPoint(Punkt(1))
-            aDetail.CreateHeatBoundary(BoundaryType.inside, Randbed_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.btInside, Randbed_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Randbed_3 As New Geo2D.Poly2
             Randbed_3.AddPoint(Punkt(1))
             Randbed_3.AddPoint(Punkt(3))
-            aDetail.CreateHeatBoundary(BoundaryType.inside, Randbed_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.btInside, Randbed_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Unbeheizt 1 (Keller ungedämmt)
             Dim Randbed_2_1 As New Geo2D.Poly2
             ' Randbed_2_1 and Randbed_2_2 meet at Punkt(60) but use different unheated conditions.
             Randbed_2_1.AddPoint(Punkt(103))
             Randbed_2_1.AddPoint(Punkt(60))
-            aDetail.CreateHeatBoundary(BoundaryType.free, Randbed_2_1, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.btOutside2, Randbed_2_1, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
 
             'Unbeheizt 2 (Holzrahmenbauwand speste Schicht)
             Dim Randbed_2_2 As New Geo2D.Poly2
             Randbed_2_2.AddPoint(Punkt(60))
             Randbed_2_2.AddPoint(Punkt(63))
-            aDetail.CreateHeatBoundary(BoundaryType.free, Randbed_2_2, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
+            aDetail.CreateHeatBoundary(BoundaryType.btOutside2, Randbed_2_2, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
 
             'U-Wert Ebene
             aDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
@@ -246,9 +246,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
 
                 Case 2
-                    aDetail.CalculationType = eCalculationType.fRSI
+                    aDetail.CalculationType = eCalculationType.ctPsi
                 Case 0, 1
-                    aDetail.CalculationType = eCalculationType.psiValue
+                    aDetail.CalculationType = eCalculationType.ctU
             End Select
 
             'abhängig von Berechnungsart

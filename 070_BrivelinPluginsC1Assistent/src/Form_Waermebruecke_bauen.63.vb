@@ -79,7 +79,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyEstrich.AddPoint(Punkt(6))
             PolyEstrich.AddPoint(Punkt(9))
             PolyEstrich.AddPoint(Punkt(3))
-            psitherm_detail.CreateHeatArea(PolyEstrich, matEstrich, False, eMeshDensity.middle, False)
+            psitherm_detail.CreateHeatArea(PolyEstrich, matEstrich, False, eMeshDensity.Normal, False)
             '  Polybetondecke und Innenwand
             '-----------------------------
             'Polybetondecke
@@ -89,7 +89,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyPBDecke.AddPoint(Punkt(2))
             PolyPBDecke.AddPoint(Punkt(8))
             PolyPBDecke.AddPoint(Punkt(5))
-            psitherm_detail.CreateHeatArea(PolyPBDecke, matDaemmung, False, eMeshDensity.gross, False)
+            psitherm_detail.CreateHeatArea(PolyPBDecke, matDaemmung, False, eMeshDensity.Low, False)
             ' The insulation symbol is drawn over the area just created, using corner points of
             ' that same area.
             Daemmung_einfuegen(psitherm_detail, Punkt(1), Punkt(2), Punkt(5))
@@ -102,7 +102,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyAussenwand_unten.AddPoint(Punkt(8))
             PolyAussenwand_unten.AddPoint(Punkt(4))
             PolyAussenwand_unten.AddPoint(Punkt(9))
-            psitherm_detail.CreateHeatArea(PolyAussenwand_unten, matDeckeYTONG, False, eMeshDensity.middle, False)
+            psitherm_detail.CreateHeatArea(PolyAussenwand_unten, matDeckeYTONG, False, eMeshDensity.Normal, False)
             ' Dämmung in Polybetondecke und Ytongwand
             Daemmung_einfuegen(psitherm_detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(psitherm_detail, Punkt(7), Punkt(10), Punkt(9))
@@ -114,7 +114,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyPutz_1.AddPoint(Punkt(21))
             PolyPutz_1.AddPoint(Punkt(22))
             PolyPutz_1.AddPoint(Punkt(23))
-            psitherm_detail.CreateHeatArea(PolyPutz_1, matMauerwerkYTONG_WD, False, eMeshDensity.gross, False)
+            psitherm_detail.CreateHeatArea(PolyPutz_1, matMauerwerkYTONG_WD, False, eMeshDensity.Low, False)
             '2. Putz
             Dim PolyPutz_2 As Poly2
             PolyPutz_2 = New Poly2
@@ -122,7 +122,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyPutz_2.AddPoint(Punkt(31))
             PolyPutz_2.AddPoint(Punkt(32))
             PolyPutz_2.AddPoint(Punkt(33))
-            psitherm_detail.CreateHeatArea(PolyPutz_2, matMauerwerkYTONG_WA, False, eMeshDensity.tenuous, False)
+            psitherm_detail.CreateHeatArea(PolyPutz_2, matMauerwerkYTONG_WA, False, eMeshDensity.High, False)
             '3. PorenbetonYTONGWD
             Dim PolyPW_1 As Poly2
             PolyPW_1 = New Poly2
@@ -130,7 +130,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyPW_1.AddPoint(Punkt(42))
             PolyPW_1.AddPoint(Punkt(45))
             PolyPW_1.AddPoint(Punkt(44))
-            psitherm_detail.CreateHeatArea(PolyPW_1, matMauerwerk_Multipor_WA, False, eMeshDensity.middle, False)
+            psitherm_detail.CreateHeatArea(PolyPW_1, matMauerwerk_Multipor_WA, False, eMeshDensity.Normal, False)
             ' Dämmung oberer Teil der Aussenwand
             Daemmung_einfuegen(psitherm_detail, Punkt(44), Punkt(43), Punkt(45))
 
@@ -143,7 +143,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Estrich_oben_rechts.AddPoint(Punkt(51))
             Estrich_oben_rechts.AddPoint(Punkt(52))
             Estrich_oben_rechts.AddPoint(Punkt(53))
-            psitherm_detail.CreateHeatArea(Estrich_oben_rechts, matPutz_Aussenwand_S, False, eMeshDensity.gross, False)
+            psitherm_detail.CreateHeatArea(Estrich_oben_rechts, matPutz_Aussenwand_S, False, eMeshDensity.Low, False)
             ' Innenwand unten
             ' ---------------
             ' Porenbetonplatte unten links wasserabweisend,
@@ -153,7 +153,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenwand_1.AddPoint(Punkt(101))
             Innenwand_1.AddPoint(Punkt(102))
             Innenwand_1.AddPoint(Punkt(103))
-            psitherm_detail.CreateHeatArea(Innenwand_1, matPutz, False, eMeshDensity.tenuous, False)
+            psitherm_detail.CreateHeatArea(Innenwand_1, matPutz, False, eMeshDensity.High, False)
             ' Kalk
             Dim Innenwand_2 As Poly2
             Innenwand_2 = New Poly2
@@ -161,21 +161,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Innenwand_2.AddPoint(Punkt(141))
             Innenwand_2.AddPoint(Punkt(142))
             Innenwand_2.AddPoint(Punkt(143))
-            psitherm_detail.CreateHeatArea(Innenwand_2, matPutz_Aussenwand_S, False, eMeshDensity.gross, False)
+            psitherm_detail.CreateHeatArea(Innenwand_2, matPutz_Aussenwand_S, False, eMeshDensity.Low, False)
             Dim Innenwand_3 As Poly2
             Innenwand_3 = New Poly2
             Innenwand_3.AddPoint(Punkt(130))
             Innenwand_3.AddPoint(Punkt(131))
             Innenwand_3.AddPoint(Punkt(132))
             Innenwand_3.AddPoint(Punkt(133))
-            psitherm_detail.CreateHeatArea(Innenwand_3, matMauerwerkYTONG_WA, False, eMeshDensity.middle, False)
+            psitherm_detail.CreateHeatArea(Innenwand_3, matMauerwerkYTONG_WA, False, eMeshDensity.Normal, False)
             Dim Innenwand_4 As Poly2
             Innenwand_4 = New Poly2
             Innenwand_4.AddPoint(Punkt(110))
             Innenwand_4.AddPoint(Punkt(111))
             Innenwand_4.AddPoint(Punkt(112))
             Innenwand_4.AddPoint(Punkt(113))
-            psitherm_detail.CreateHeatArea(Innenwand_4, matStahlbeton, False, eMeshDensity.gross, False)
+            psitherm_detail.CreateHeatArea(Innenwand_4, matStahlbeton, False, eMeshDensity.Low, False)
             ' ----Boden----
             Dim Boden_oben_mitte As Poly2
             Boden_oben_mitte = New Poly2
@@ -183,21 +183,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Boden_oben_mitte.AddPoint(Punkt(61))
             Boden_oben_mitte.AddPoint(Punkt(62))
             Boden_oben_mitte.AddPoint(Punkt(63))
-            psitherm_detail.CreateHeatArea(Boden_oben_mitte, matMauerwerkYTONG_WD, False, eMeshDensity.gross, False)
+            psitherm_detail.CreateHeatArea(Boden_oben_mitte, matMauerwerkYTONG_WD, False, eMeshDensity.Low, False)
             Dim Boden_oben_mitte_Daemm_links As Poly2
             Boden_oben_mitte_Daemm_links = New Poly2
             Boden_oben_mitte_Daemm_links.AddPoint(Punkt(70))
             Boden_oben_mitte_Daemm_links.AddPoint(Punkt(71))
             Boden_oben_mitte_Daemm_links.AddPoint(Punkt(72))
             Boden_oben_mitte_Daemm_links.AddPoint(Punkt(73))
-            psitherm_detail.CreateHeatArea(Boden_oben_mitte_Daemm_links, matMauerwerkYTONG_WD_2, False, eMeshDensity.tenuous, False)
+            psitherm_detail.CreateHeatArea(Boden_oben_mitte_Daemm_links, matMauerwerkYTONG_WD_2, False, eMeshDensity.High, False)
             Dim Boden_unten_mitte_Kalk_links As Poly2
             Boden_unten_mitte_Kalk_links = New Poly2
             Boden_unten_mitte_Kalk_links.AddPoint(Punkt(80))
             Boden_unten_mitte_Kalk_links.AddPoint(Punkt(81))
             Boden_unten_mitte_Kalk_links.AddPoint(Punkt(82))
             Boden_unten_mitte_Kalk_links.AddPoint(Punkt(83))
-            psitherm_detail.CreateHeatArea(Boden_unten_mitte_Kalk_links, matPutz_Aussenwand_S, False, eMeshDensity.gross, False)
+            psitherm_detail.CreateHeatArea(Boden_unten_mitte_Kalk_links, matPutz_Aussenwand_S, False, eMeshDensity.Low, False)
             ' ----------- Wand Holzständerbau ohne dämmung
             ' 1. Putz innen
             Dim WP5 As Poly2
@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Beplankung_innen = Auswahl_Material(0).AecMaterial
             ' This is the only area created with True as the third argument. It is the extra strip
             ' placed 1 m outside the outer wall face.
-            psitherm_detail.CreateHeatArea(WP5, Beplankung_innen, True, eMeshDensity.tenuous, False)
+            psitherm_detail.CreateHeatArea(WP5, Beplankung_innen, True, eMeshDensity.High, False)
             ' Einfügen der Randbedingungen
             ' ---------------------------------
             ' 1. Aussenrandbedingungen
@@ -263,9 +263,9 @@ Partial Public Class Form_Waermebruecke_bauen
             psitherm_detail.CreateUValueSection(U_Punkt_vonI, U_Punkt_bisI, "U2", Wirkungslaenge(2), 1)
             Select Case Berechnungsart
                 Case 0, 1
-                    psitherm_detail.CalculationType = eCalculationType.psiValue
+                    psitherm_detail.CalculationType = eCalculationType.TemperatureField
                 Case 2
-                    psitherm_detail.CalculationType = eCalculationType.fRSI
+                    psitherm_detail.CalculationType = eCalculationType.HeatFlow
             End Select
             '----------------------------------------------------------------------------------------------------------------------
             '   Beschriftung---------------------------------------------------------------------------------------------------

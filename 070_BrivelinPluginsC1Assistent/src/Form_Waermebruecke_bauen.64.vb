@@ -57,7 +57,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Rand_Decke.AddPoint(Punkt(6))
 			Rand_Decke.AddPoint(Punkt(9))
 			Rand_Decke.AddPoint(Punkt(3))
-			Waermebruecke.CreateHeatArea(Rand_Decke, Material_Estrich_COM, False, eMeshDensity.middle, False)
+			Waermebruecke.CreateHeatArea(Rand_Decke, Material_Estrich_COM, False, eMeshDensity.Normal, False)
 
 
 			Dim Rand_Schicht_oben As Poly2 = New Poly2()
@@ -66,7 +66,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Rand_Schicht_oben.AddPoint(Punkt(2))
 			Rand_Schicht_oben.AddPoint(Punkt(8))
 			Rand_Schicht_oben.AddPoint(Punkt(5))
-			Waermebruecke.CreateHeatArea(Rand_Schicht_oben, Material_Daemmung, False, eMeshDensity.gross, False)
+			Waermebruecke.CreateHeatArea(Rand_Schicht_oben, Material_Daemmung, False, eMeshDensity.Coarse, False)
 
 			Daemmung_einfuegen(Waermebruecke, Punkt(1), Punkt(2), Punkt(5))
 
@@ -76,7 +76,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Rand_Schicht_unten.AddPoint(Punkt(8))
 			Rand_Schicht_unten.AddPoint(Punkt(4))
 			Rand_Schicht_unten.AddPoint(Punkt(9))
-			Waermebruecke.CreateHeatArea(Rand_Schicht_unten, Material_Mauerwerk_YTONG, False, eMeshDensity.middle, False)
+			Waermebruecke.CreateHeatArea(Rand_Schicht_unten, Material_Mauerwerk_YTONG, False, eMeshDensity.Normal, False)
 
 			Daemmung_einfuegen(Waermebruecke, Punkt(8), Punkt(4), Punkt(10))
 			Daemmung_einfuegen(Waermebruecke, Punkt(7), Punkt(10), Punkt(9))
@@ -87,14 +87,14 @@ Partial Public Class Form_Waermebruecke_bauen
 			Rand_Mauerwerk_oben_links.AddPoint(Punkt(21))
 			Rand_Mauerwerk_oben_links.AddPoint(Punkt(22))
 			Rand_Mauerwerk_oben_links.AddPoint(Punkt(23))
-			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_oben_links, Material_Mauerwerk_YTONG_WM, False, eMeshDensity.gross, False)
+			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_oben_links, Material_Mauerwerk_YTONG_WM, False, eMeshDensity.Coarse, False)
 
 			Dim Rand_Mauerwerk_Mitte_links As Poly2 = New Poly2()
 			Rand_Mauerwerk_Mitte_links.AddPoint(Punkt(30))
 			Rand_Mauerwerk_Mitte_links.AddPoint(Punkt(31))
 			Rand_Mauerwerk_Mitte_links.AddPoint(Punkt(32))
 			Rand_Mauerwerk_Mitte_links.AddPoint(Punkt(33))
-			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_Mitte_links, Material_Decke_YTONG_WM, False, eMeshDensity.tenuous, False)
+			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_Mitte_links, Material_Decke_YTONG_WM, False, eMeshDensity.Refined, False)
 
 			Dim Rand_Ziegel_oben_twischen As Poly2 = New Poly2()
 
@@ -102,7 +102,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Rand_Ziegel_oben_twischen.AddPoint(Punkt(42))
 			Rand_Ziegel_oben_twischen.AddPoint(Punkt(45))
 			Rand_Ziegel_oben_twischen.AddPoint(Punkt(44))
-			Waermebruecke.CreateHeatArea(Rand_Ziegel_oben_twischen, Material_Putz_Putz, False, eMeshDensity.middle, False)
+			Waermebruecke.CreateHeatArea(Rand_Ziegel_oben_twischen, Material_Putz_Putz, False, eMeshDensity.Normal, False)
 
 			Daemmung_einfuegen(Waermebruecke, Punkt(44), Punkt(43), Punkt(45))
 
@@ -112,21 +112,21 @@ Partial Public Class Form_Waermebruecke_bauen
 			Rand_Mauerwerk_unten_rechts.AddPoint(Punkt(51))
 			Rand_Mauerwerk_unten_rechts.AddPoint(Punkt(52))
 			Rand_Mauerwerk_unten_rechts.AddPoint(Punkt(53))
-			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_unten_rechts, Material_Mauerwerk_YTONG_Putz, False, eMeshDensity.gross, False)
+			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_unten_rechts, Material_Mauerwerk_YTONG_Putz, False, eMeshDensity.Coarse, False)
 
 			Dim Rand_Mauerwerk_unten_links As Poly2 = New Poly2()
 			Rand_Mauerwerk_unten_links.AddPoint(Punkt(100))
 			Rand_Mauerwerk_unten_links.AddPoint(Punkt(101))
 			Rand_Mauerwerk_unten_links.AddPoint(Punkt(102))
 			Rand_Mauerwerk_unten_links.AddPoint(Punkt(103))
-			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_unten_links, Material_Putz_COM, False, eMeshDensity.tenuous, False)
+			Waermebruecke.CreateHeatArea(Rand_Mauerwerk_unten_links, Material_Putz_COM, False, eMeshDensity.Refined, False)
 
 			Dim Rand_montageluecke As Poly2 = New Poly2()
 			Rand_montageluecke.AddPoint(Punkt(140))
 			Rand_montageluecke.AddPoint(Punkt(141))
 			Rand_montageluecke.AddPoint(Punkt(142))
 			Rand_montageluecke.AddPoint(Punkt(143))
-			Waermebruecke.CreateHeatArea(Rand_montageluecke, Material_Mauerwerk_YTONG_Putz, False, eMeshDensity.gross, False)
+			Waermebruecke.CreateHeatArea(Rand_montageluecke, Material_Mauerwerk_YTONG_Putz, False, eMeshDensity.Coarse, False)
 
 
 			Dim Rand_Ziegel_unten_links As Poly2 = New Poly2()
@@ -134,35 +134,35 @@ Partial Public Class Form_Waermebruecke_bauen
 			Rand_Ziegel_unten_links.AddPoint(Punkt(131))
 			Rand_Ziegel_unten_links.AddPoint(Punkt(132))
 			Rand_Ziegel_unten_links.AddPoint(Punkt(133))
-			Waermebruecke.CreateHeatArea(Rand_Ziegel_unten_links, Material_Decke_YTONG_WM, False, eMeshDensity.middle, False)
+			Waermebruecke.CreateHeatArea(Rand_Ziegel_unten_links, Material_Decke_YTONG_WM, False, eMeshDensity.Normal, False)
 
 			Dim Rand_Geschoss_unten_links As Poly2 = New Poly2()
 			Rand_Geschoss_unten_links.AddPoint(Punkt(110))
 			Rand_Geschoss_unten_links.AddPoint(Punkt(111))
 			Rand_Geschoss_unten_links.AddPoint(Punkt(112))
 			Rand_Geschoss_unten_links.AddPoint(Punkt(113))
-			Waermebruecke.CreateHeatArea(Rand_Geschoss_unten_links, Material_Auswahl_9, False, eMeshDensity.gross, False)
+			Waermebruecke.CreateHeatArea(Rand_Geschoss_unten_links, Material_Auswahl_9, False, eMeshDensity.Coarse, False)
 
 			Dim Rand_Oberwand_oben As Poly2 = New Poly2()
 			Rand_Oberwand_oben.AddPoint(Punkt(60))
 			Rand_Oberwand_oben.AddPoint(Punkt(61))
 			Rand_Oberwand_oben.AddPoint(Punkt(62))
 			Rand_Oberwand_oben.AddPoint(Punkt(63))
-			Waermebruecke.CreateHeatArea(Rand_Oberwand_oben, Material_Mauerwerk_YTONG_WM, False, eMeshDensity.gross, False)
+			Waermebruecke.CreateHeatArea(Rand_Oberwand_oben, Material_Mauerwerk_YTONG_WM, False, eMeshDensity.Coarse, False)
 
 			Dim Rand_Oberwand_Putz_mitte As Poly2 = New Poly2()
 			Rand_Oberwand_Putz_mitte.AddPoint(Punkt(70))
 			Rand_Oberwand_Putz_mitte.AddPoint(Punkt(71))
 			Rand_Oberwand_Putz_mitte.AddPoint(Punkt(72))
 			Rand_Oberwand_Putz_mitte.AddPoint(Punkt(73))
-			Waermebruecke.CreateHeatArea(Rand_Oberwand_Putz_mitte, Material_Auswahl_8, False, eMeshDensity.tenuous, False)
+			Waermebruecke.CreateHeatArea(Rand_Oberwand_Putz_mitte, Material_Auswahl_8, False, eMeshDensity.Refined, False)
 
 			Dim Rand_Oberwand_Putz_unten As Poly2 = New Poly2()
 			Rand_Oberwand_Putz_unten.AddPoint(Punkt(80))
 			Rand_Oberwand_Putz_unten.AddPoint(Punkt(81))
 			Rand_Oberwand_Putz_unten.AddPoint(Punkt(82))
 			Rand_Oberwand_Putz_unten.AddPoint(Punkt(83))
-			Waermebruecke.CreateHeatArea(Rand_Oberwand_Putz_unten, Material_Mauerwerk_YTONG_Putz, False, eMeshDensity.gross, False)
+			Waermebruecke.CreateHeatArea(Rand_Oberwand_Putz_unten, Material_Mauerwerk_YTONG_Putz, False, eMeshDensity.Coarse, False)
 
 
 			Dim Symetrie_links As Poly2 = New Poly2()
@@ -174,7 +174,7 @@ Partial Public Class Form_Waermebruecke_bauen
 			Dim Material_Symetrie As IAECMaterial = Auswahl_Material(0).AecMaterial
 			' This is the only area that passes True as the third argument, and the only one that
 			' takes its material from selector 0.
-			Waermebruecke.CreateHeatArea(Symetrie_links, Material_Symetrie, True, eMeshDensity.tenuous, False)
+			Waermebruecke.CreateHeatArea(Symetrie_links, Material_Symetrie, True, eMeshDensity.Refined, False)
 
 			Dim Rand_Auszen_1 As Poly2 = New Poly2()
 			Rand_Auszen_1.AddPoint(Punkt(82))
@@ -215,9 +215,9 @@ Partial Public Class Form_Waermebruecke_bauen
 			' Any value other than 0, 1 or 2 leaves CalculationType as CreatePsiThermView set it.
 			Select Case Berechungsart
 				Case 0, 1
-					Waermebruecke.CalculationType = eCalculationType.psiValue
+					Waermebruecke.CalculationType = eCalculationType.Symetrisch_Achse_links_oben
 				Case 2
-					Waermebruecke.CalculationType = eCalculationType.fRSI
+					Waermebruecke.CalculationType = eCalculationType.Symetrisch_Achse_rechts_unten
 			End Select
 
 			' Dimension chains are added only for calculation types 0 and 1. For type 2 the detail

@@ -65,7 +65,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Daemmung.AddPoint(Punkt(2))
             Fl_Daemmung.AddPoint(Punkt(8))
             Fl_Daemmung.AddPoint(Punkt(5))
-            PsiThermObject.CreateHeatArea(Fl_Daemmung, MA_Daemmung, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Daemmung, MA_Daemmung, False, eMeshDensity.coarse, False)
             Daemmung_einfuegen(PsiThermObject, Punkt(1), Punkt(2), Punkt(5))
             '________________________________
             Dim Fl_Wirkungslaenge_Dach As New Poly2
@@ -83,28 +83,28 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_AW_EPS.AddPoint(Punkt(21))
             Fl_AW_EPS.AddPoint(Punkt(22))
             Fl_AW_EPS.AddPoint(Punkt(23))
-            PsiThermObject.CreateHeatArea(Fl_AW_EPS, MA_Decke_YTONG, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_AW_EPS, MA_Decke_YTONG, False, eMeshDensity.coarse, False)
             '_______________________________________
             Dim Fl_Ring_Anker As New Poly2
             Fl_Ring_Anker.AddPoint(Punkt(30))
             Fl_Ring_Anker.AddPoint(Punkt(31))
             Fl_Ring_Anker.AddPoint(Punkt(32))
             Fl_Ring_Anker.AddPoint(Punkt(33))
-            PsiThermObject.CreateHeatArea(Fl_Ring_Anker, MA_Mauerwerk_YTONG_WM, False, eMeshDensity.veryTenuous, False)
+            PsiThermObject.CreateHeatArea(Fl_Ring_Anker, MA_Mauerwerk_YTONG_WM, False, eMeshDensity.maximum, False)
 
             Dim Fl_Mauerwerk_Yton_WM_EPS_037_Links As New Poly2
             Fl_Mauerwerk_Yton_WM_EPS_037_Links.AddPoint(Punkt(40))
             Fl_Mauerwerk_Yton_WM_EPS_037_Links.AddPoint(Punkt(41))
             Fl_Mauerwerk_Yton_WM_EPS_037_Links.AddPoint(Punkt(42))
             Fl_Mauerwerk_Yton_WM_EPS_037_Links.AddPoint(Punkt(43))
-            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Links, MA_Putz, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Links, MA_Putz, False, eMeshDensity.coarse, False)
             '________________________
             Dim Fl_Mauerwerk_Yton_WM_EPS_037_Rechts As New Poly2
             Fl_Mauerwerk_Yton_WM_EPS_037_Rechts.AddPoint(Punkt(100))
             Fl_Mauerwerk_Yton_WM_EPS_037_Rechts.AddPoint(Punkt(101))
             Fl_Mauerwerk_Yton_WM_EPS_037_Rechts.AddPoint(Punkt(102))
             Fl_Mauerwerk_Yton_WM_EPS_037_Rechts.AddPoint(Punkt(103))
-            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Rechts, MA_Fenster, False, eMeshDensity.veryTenuous, False)
+            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Rechts, MA_Fenster, False, eMeshDensity.maximum, False)
             '___________________
 
             Dim Fl_Mauerwerk_Yton_WM_EPS_037_Verlauf As New Poly2
@@ -112,7 +112,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Mauerwerk_Yton_WM_EPS_037_Verlauf.AddPoint(Punkt(141))
             Fl_Mauerwerk_Yton_WM_EPS_037_Verlauf.AddPoint(Punkt(142))
             Fl_Mauerwerk_Yton_WM_EPS_037_Verlauf.AddPoint(Punkt(143))
-            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Verlauf, MA_Putz, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Verlauf, MA_Putz, False, eMeshDensity.coarse, False)
             '______________________________
             Dim Fl_Daemmung_Fenster_Sturz As New Poly2
             Fl_Daemmung_Fenster_Sturz.AddPoint(Punkt(130))
@@ -126,7 +126,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Mauerwerk_Yton_WM_EPS_037_Kuehlwand.AddPoint(Punkt(121))
             Fl_Mauerwerk_Yton_WM_EPS_037_Kuehlwand.AddPoint(Punkt(122))
             Fl_Mauerwerk_Yton_WM_EPS_037_Kuehlwand.AddPoint(Punkt(123))
-            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Kuehlwand, MA_Daemmung_Laibung, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Kuehlwand, MA_Daemmung_Laibung, False, eMeshDensity.coarse, False)
             '_____________
             Daemmung_einfuegen(PsiThermObject, Punkt(120), Punkt(123), Punkt(121))
             '_______________________________
@@ -135,7 +135,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Fenster_Aussen_Verlauf.AddPoint(Punkt(111))
             Fl_Fenster_Aussen_Verlauf.AddPoint(Punkt(112))
             Fl_Fenster_Aussen_Verlauf.AddPoint(Punkt(113))
-            PsiThermObject.CreateHeatArea(Fl_Fenster_Aussen_Verlauf, MA_Mauerwerk_YTONG_WM_EPS037_Rechts_UNSICHTBAR, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Fenster_Aussen_Verlauf, MA_Mauerwerk_YTONG_WM_EPS037_Rechts_UNSICHTBAR, False, eMeshDensity.coarse, False)
 
             Dim Fl_Daemmung_Fenster_Laibung_OG_Oben As New Poly2
             Fl_Daemmung_Fenster_Laibung_OG_Oben.AddPoint(Punkt(60))
@@ -144,7 +144,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Daemmung_Fenster_Laibung_OG_Oben.AddPoint(Punkt(57))
             Fl_Daemmung_Fenster_Laibung_OG_Oben.AddPoint(Punkt(58))
             Fl_Daemmung_Fenster_Laibung_OG_Oben.AddPoint(Punkt(59))
-            PsiThermObject.CreateHeatArea(Fl_Daemmung_Fenster_Laibung_OG_Oben, MA_Decke_YTONG, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Daemmung_Fenster_Laibung_OG_Oben, MA_Decke_YTONG, False, eMeshDensity.coarse, False)
 
             Dim Fl_Daemmung_Fenster_Laibung_OG_Unten As New Poly2
             Fl_Daemmung_Fenster_Laibung_OG_Unten.AddPoint(Punkt(62))
@@ -153,21 +153,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Daemmung_Fenster_Laibung_OG_Unten.AddPoint(Punkt(65))
             Fl_Daemmung_Fenster_Laibung_OG_Unten.AddPoint(Punkt(66))
             Fl_Daemmung_Fenster_Laibung_OG_Unten.AddPoint(Punkt(67))
-            PsiThermObject.CreateHeatArea(Fl_Daemmung_Fenster_Laibung_OG_Unten, MA_Decke_YTONG, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Daemmung_Fenster_Laibung_OG_Unten, MA_Decke_YTONG, False, eMeshDensity.coarse, False)
 
             Dim Fl_WAW_Estrich_EG As New Poly2
             Fl_WAW_Estrich_EG.AddPoint(Punkt(70))
             Fl_WAW_Estrich_EG.AddPoint(Punkt(71))
             Fl_WAW_Estrich_EG.AddPoint(Punkt(75))
             Fl_WAW_Estrich_EG.AddPoint(Punkt(74))
-            PsiThermObject.CreateHeatArea(Fl_WAW_Estrich_EG, MA_Mauerwerk_YTONG_WM_EPS037_Links_UNSICHTBAR, False, eMeshDensity.veryTenuous, False)
+            PsiThermObject.CreateHeatArea(Fl_WAW_Estrich_EG, MA_Mauerwerk_YTONG_WM_EPS037_Links_UNSICHTBAR, False, eMeshDensity.maximum, False)
 
             Dim Fl_Mauerwerk_Yton_WM_EPS_037_Aussenbreite As New Poly2
             Fl_Mauerwerk_Yton_WM_EPS_037_Aussenbreite.AddPoint(Punkt(72))
             Fl_Mauerwerk_Yton_WM_EPS_037_Aussenbreite.AddPoint(Punkt(73))
             Fl_Mauerwerk_Yton_WM_EPS_037_Aussenbreite.AddPoint(Punkt(77))
             Fl_Mauerwerk_Yton_WM_EPS_037_Aussenbreite.AddPoint(Punkt(76))
-            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Aussenbreite, MA_Mauerwerk_YTONG, False, eMeshDensity.veryTenuous, False)
+            PsiThermObject.CreateHeatArea(Fl_Mauerwerk_Yton_WM_EPS_037_Aussenbreite, MA_Mauerwerk_YTONG, False, eMeshDensity.maximum, False)
             '__________________________
             Dim Fl_Dach_Decke As New Poly2
             Fl_Dach_Decke.AddPoint(Punkt(80))
@@ -176,7 +176,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Dach_Decke.AddPoint(Punkt(85))
             Fl_Dach_Decke.AddPoint(Punkt(86))
             Fl_Dach_Decke.AddPoint(Punkt(87))
-            PsiThermObject.CreateHeatArea(Fl_Dach_Decke, MA_Putz, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Dach_Decke, MA_Putz, False, eMeshDensity.coarse, False)
 
             Dim Fl_Mauerwerk As New Poly2
             Fl_Mauerwerk.AddPoint(Punkt(90))
@@ -185,7 +185,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Mauerwerk.AddPoint(Punkt(83))
             Fl_Mauerwerk.AddPoint(Punkt(88))
             Fl_Mauerwerk.AddPoint(Punkt(89))
-            PsiThermObject.CreateHeatArea(Fl_Mauerwerk, MA_Putz, False, eMeshDensity.gross, False)
+            PsiThermObject.CreateHeatArea(Fl_Mauerwerk, MA_Putz, False, eMeshDensity.coarse, False)
 
             Dim Fl_Fenster As New Poly2
             Fl_Fenster.AddPoint(Punkt(50))
@@ -194,7 +194,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Fl_Fenster.AddPoint(Punkt(53))
 
             ' Fl_Fenster is the only area created with the last flag True.
-            PsiThermObject.CreateHeatArea(Fl_Fenster, MA_Ring_Anker_WDVS, False, eMeshDensity.gross, True)
+            PsiThermObject.CreateHeatArea(Fl_Fenster, MA_Ring_Anker_WDVS, False, eMeshDensity.coarse, True)
             '______________________________
             Dim Fl_Oeffnung_Aussenluftschiht As New Poly2
             Fl_Oeffnung_Aussenluftschiht.AddPoint(Punkt(150))
@@ -208,7 +208,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' This is the only area created with the third flag True, and the only one that uses
             ' selector 0.
-            PsiThermObject.CreateHeatArea(Fl_Oeffnung_Aussenluftschiht, MA_Oeffnung, True, eMeshDensity.veryTenuous, False)
+            PsiThermObject.CreateHeatArea(Fl_Oeffnung_Aussenluftschiht, MA_Oeffnung, True, eMeshDensity.maximum, False)
 
             ' ########## Randbedingungen erzeugen ##########
             Dim RB_Aussen As New Poly2
@@ -222,7 +222,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' corners of Fl_Mauerwerk, and 84 and 85 are corners of Fl_Dach_Decke, so the boundary
             ' runs along edges of those areas. Moving one of these points moves both the area and
             ' the boundary.
-            PsiThermObject.CreateHeatBoundary(BoundaryType.outside, RB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.Aussen, RB_Aussen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB_Innen As New Poly2
             RB_Innen.AddPoint(Punkt(23))
@@ -230,17 +230,17 @@ Partial Public Class Form_Waermebruecke_bauen
             ' The four interior boundaries share every parameter and meet end to end. RB_Innen and
             ' RB_Innen_Estrich meet at Punkt(1); RB_Innen_Sturz and RB_Innen_Laibung meet at
             ' Punkt(60).
-            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_Estrich As New Poly2
             RB_Innen_Estrich.AddPoint(Punkt(1))
             RB_Innen_Estrich.AddPoint(Punkt(3))
-            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen_Estrich, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen_Estrich, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_Sturz As New Poly2
             RB_Innen_Sturz.AddPoint(Punkt(103))
             RB_Innen_Sturz.AddPoint(Punkt(60))
-            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen_Sturz, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen_Sturz, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_Innen_Laibung As New Poly2
             RB_Innen_Laibung.AddPoint(Punkt(60))
@@ -251,7 +251,7 @@ Partial Public Class Form_Waermebruecke_bauen
             RB_Innen_Laibung.AddPoint(Punkt(63))
             ' The reveal boundary runs over points of two areas: 60, 59 and 58 from OG_Oben, and
             ' 65, 64 and 63 from OG_Unten.
-            PsiThermObject.CreateHeatBoundary(BoundaryType.inside, RB_Innen_Laibung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiThermObject.CreateHeatBoundary(BoundaryType.Innen, RB_Innen_Laibung, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' ########## Wirkungslinie definieren ##########
             ' U für links erzeugen
@@ -276,9 +276,9 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
                 Case 0, 1
 
-                    PsiThermObject.CalculationType = eCalculationType.psiValue
+                    PsiThermObject.CalculationType = eCalculationType.Isothermal
                 Case 2
-                    PsiThermObject.CalculationType = eCalculationType.fRSI
+                    PsiThermObject.CalculationType = eCalculationType.Comparative
             End Select
             ' ########## Massketten definieren ##########
             If Berechnungsart = 0 Or Berechnungsart = 1 Then ' Isotherm

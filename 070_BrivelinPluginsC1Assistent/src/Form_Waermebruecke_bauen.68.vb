@@ -56,20 +56,20 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(6))
             p.AddPoint(Punkt(9))
             p.AddPoint(Punkt(3))
-            psiObj.CreateHeatArea(p, Wdam_Wolle, False, eMeshDensity.tenuous, False)
+            psiObj.CreateHeatArea(p, Wdam_Wolle, False, eMeshDensity.Fein, False)
             p = New Poly2()
             p.AddPoint(Punkt(1))
             p.AddPoint(Punkt(2))
             p.AddPoint(Punkt(8))
             p.AddPoint(Punkt(5))
-            psiObj.CreateHeatArea(p, Beton_Putz, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, Beton_Putz, False, eMeshDensity.Mittel, False)
             Daemmung_einfuegen(psiObj, Punkt(1), Punkt(2), Punkt(5))
             p = New Poly2()
             p.AddPoint(Punkt(6))
             p.AddPoint(Punkt(8))
             p.AddPoint(Punkt(4))
             p.AddPoint(Punkt(9))
-            psiObj.CreateHeatArea(p, Beton_Azushub, False, eMeshDensity.tenuous, False)
+            psiObj.CreateHeatArea(p, Beton_Azushub, False, eMeshDensity.Fein, False)
             Daemmung_einfuegen(psiObj, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(psiObj, Punkt(7), Punkt(10), Punkt(9))
 
@@ -79,49 +79,49 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(21))
             p.AddPoint(Punkt(22))
             p.AddPoint(Punkt(23))
-            psiObj.CreateHeatArea(p, Holz, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, Holz, False, eMeshDensity.Mittel, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(30))
             p.AddPoint(Punkt(31))
             p.AddPoint(Punkt(32))
             p.AddPoint(Punkt(33))
-            psiObj.CreateHeatArea(p, Dampfsperre, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(p, Dampfsperre, False, eMeshDensity.Grob, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(40))
             p.AddPoint(Punkt(41))
             p.AddPoint(Punkt(42))
             p.AddPoint(Punkt(43))
-            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.Mittel, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(100))
             p.AddPoint(Punkt(101))
             p.AddPoint(Punkt(102))
             p.AddPoint(Punkt(103))
-            psiObj.CreateHeatArea(p, flaechen_Daemmung, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(p, flaechen_Daemmung, False, eMeshDensity.Grob, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(140))
             p.AddPoint(Punkt(141))
             p.AddPoint(Punkt(142))
             p.AddPoint(Punkt(143))
-            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.Mittel, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(130))
             p.AddPoint(Punkt(131))
             p.AddPoint(Punkt(132))
             p.AddPoint(Punkt(133))
-            psiObj.CreateHeatArea(p, Dampfsperre, False, eMeshDensity.tenuous, False)
+            psiObj.CreateHeatArea(p, Dampfsperre, False, eMeshDensity.Fein, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(120))
             p.AddPoint(Punkt(121))
             p.AddPoint(Punkt(122))
             p.AddPoint(Punkt(123))
-            psiObj.CreateHeatArea(p, Beton_Mauer, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, Beton_Mauer, False, eMeshDensity.Mittel, False)
             Daemmung_einfuegen(psiObj, Punkt(120), Punkt(123), Punkt(121))
 
             p = New Poly2()
@@ -129,7 +129,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(111))
             p.AddPoint(Punkt(112))
             p.AddPoint(Punkt(113))
-            psiObj.CreateHeatArea(p, Unbeheizt_Dummy, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, Unbeheizt_Dummy, False, eMeshDensity.Mittel, False)
 
             '-------------------------------
             p = New Poly2()
@@ -139,7 +139,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(57))
             p.AddPoint(Punkt(58))
             p.AddPoint(Punkt(59))
-            psiObj.CreateHeatArea(p, Holz, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, Holz, False, eMeshDensity.Mittel, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(62))
@@ -148,7 +148,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(65))
             p.AddPoint(Punkt(66))
             p.AddPoint(Punkt(67))
-            psiObj.CreateHeatArea(p, Holz, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, Holz, False, eMeshDensity.Mittel, False)
 
             '-------------------------------
             p = New Poly2()
@@ -156,14 +156,14 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(71))
             p.AddPoint(Punkt(75))
             p.AddPoint(Punkt(74))
-            psiObj.CreateHeatArea(p, Boden_Dummy, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(p, Boden_Dummy, False, eMeshDensity.Grob, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(72))
             p.AddPoint(Punkt(73))
             p.AddPoint(Punkt(77))
             p.AddPoint(Punkt(76))
-            psiObj.CreateHeatArea(p, Ausgleich, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(p, Ausgleich, False, eMeshDensity.Grob, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(80))
@@ -172,7 +172,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(85))
             p.AddPoint(Punkt(86))
             p.AddPoint(Punkt(87))
-            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.Mittel, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(90))
@@ -181,14 +181,14 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(83))
             p.AddPoint(Punkt(88))
             p.AddPoint(Punkt(89))
-            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(p, EPS, False, eMeshDensity.Mittel, False)
 
             p = New Poly2()
             p.AddPoint(Punkt(50))
             p.AddPoint(Punkt(51))
             p.AddPoint(Punkt(52))
             p.AddPoint(Punkt(53))
-            psiObj.CreateHeatArea(p, Profil, False, eMeshDensity.middle, True)
+            psiObj.CreateHeatArea(p, Profil, False, eMeshDensity.Mittel, True)
 
             p = New Poly2()
             p.AddPoint(Punkt(150))
@@ -198,7 +198,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Selector 0 is read only here, for the last area, and not in the material block
             ' above.
             Dim EPS1 As IAECMaterial = Auswahl_Material(0).AecMaterial
-            psiObj.CreateHeatArea(p, EPS1, True, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(p, EPS1, True, eMeshDensity.Grob, False)
             ' Materialdefinition Ende
 
 
@@ -212,23 +212,23 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(85))
             p.AddPoint(Punkt(84))
             p.AddPoint(Punkt(42))
-            psiObj.CreateHeatBoundary(BoundaryType.outside, p, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Beheizt, p, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' The inner climate is given as two separate segments that meet at Punkt(1), not as
             ' one polyline through 23, 1 and 3.
             p = New Poly2()
             p.AddPoint(Punkt(23))
             p.AddPoint(Punkt(1))
-            psiObj.CreateHeatBoundary(BoundaryType.inside, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Innenklima, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             p = New Poly2()
             p.AddPoint(Punkt(1))
             p.AddPoint(Punkt(3))
-            psiObj.CreateHeatBoundary(BoundaryType.inside, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Innenklima, p, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             p = New Poly2()
             p.AddPoint(Punkt(103))
             p.AddPoint(Punkt(60))
-            psiObj.CreateHeatBoundary(BoundaryType.free, p, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Unbeheizt, p, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
             p = New Poly2()
             p.AddPoint(Punkt(60))
             p.AddPoint(Punkt(59))
@@ -236,16 +236,16 @@ Partial Public Class Form_Waermebruecke_bauen
             p.AddPoint(Punkt(65))
             p.AddPoint(Punkt(64))
             p.AddPoint(Punkt(63))
-            psiObj.CreateHeatBoundary(BoundaryType.free, p, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Unbeheizt, p, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
             ' Randbedingungen Ende
             psiObj.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
             psiObj.CreateUValueSection(Punkt(202), Punkt(203), "U2", Wirkungslaenge(2), 0.6)
             ' Values other than 0, 1 and 2 leave CalculationType as CreatePsiThermView set it.
             Select Case wahl
                 Case 0, 1
-                    psiObj.CalculationType = eCalculationType.psiValue
+                    psiObj.CalculationType = eCalculationType.PsiTwoD
                 Case 2
-                    psiObj.CalculationType = eCalculationType.fRSI
+                    psiObj.CalculationType = eCalculationType.PsiTwoD_and_ThreeD
             End Select
             ' Dimension chains are added only for the pure 2D types 0 and 1, not for type 2.
             If wahl = 0 Or wahl = 1 Then

@@ -240,10 +240,10 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' The message depends on the detail's calculation type. Any type other than
                 ' Psi_Wert and fRSi_Wert gets the generic failure text.
                 Select Case Berechnungsart
-                    Case eCalculationType.psiValue
+                    Case eCalculationType.Psi_Wert
                         MessageBox.Show("Die Berechnung des Psi-Wertes ist fehlgeschlagen")
 
-                    Case eCalculationType.fRSI
+                    Case eCalculationType.fRSi_Wert
                         MessageBox.Show("Die Berechnung des fRSI-Wertes ist fehlgeschlagen")
 
                     Case Else

@@ -79,7 +79,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly22.AddPoint(Punkt(2))
             Poly22.AddPoint(Punkt(8))
             Poly22.AddPoint(Punkt(5))
-            Call ThermHeatDetail.CreateHeatArea(Poly22, Material_Estrich_2, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly22, Material_Estrich_2, , eMeshDensity.Low)
             Call Daemmung_einfuegen(ThermHeatDetail, Punkt(1), Punkt(2), Punkt(5))
 
             Dim Poly23 As New Poly2
@@ -96,14 +96,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly26.AddPoint(Punkt(21))
             Poly26.AddPoint(Punkt(22))
             Poly26.AddPoint(Punkt(23))
-            Call ThermHeatDetail.CreateHeatArea(Poly26, Material_Daemmung_6, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly26, Material_Daemmung_6, , eMeshDensity.Low)
 
             Dim Poly29 As New Poly2
             Poly29.AddPoint(Punkt(30))
             Poly29.AddPoint(Punkt(31))
             Poly29.AddPoint(Punkt(32))
             Poly29.AddPoint(Punkt(33))
-            Call ThermHeatDetail.CreateHeatArea(Poly29, Material_Mauerwerk_7, , eMeshDensity.tenuous)
+            Call ThermHeatDetail.CreateHeatArea(Poly29, Material_Mauerwerk_7, , eMeshDensity.High)
 
             Dim Poly210 As New Poly2
             Poly210.AddPoint(Punkt(43))
@@ -126,21 +126,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly218.AddPoint(Punkt(51))
             Poly218.AddPoint(Punkt(52))
             Poly218.AddPoint(Punkt(53))
-            Call ThermHeatDetail.CreateHeatArea(Poly218, Material_Erdreich_9, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly218, Material_Erdreich_9, , eMeshDensity.Low)
 
             Dim Poly219 As New Poly2
             Poly219.AddPoint(Punkt(100))
             Poly219.AddPoint(Punkt(101))
             Poly219.AddPoint(Punkt(102))
             Poly219.AddPoint(Punkt(103))
-            Call ThermHeatDetail.CreateHeatArea(Poly219, Material_Stahlbeton_5, , eMeshDensity.tenuous)
+            Call ThermHeatDetail.CreateHeatArea(Poly219, Material_Stahlbeton_5, , eMeshDensity.High)
 
             Dim Poly220 As New Poly2
             Poly220.AddPoint(Punkt(140))
             Poly220.AddPoint(Punkt(141))
             Poly220.AddPoint(Punkt(142))
             Poly220.AddPoint(Punkt(143))
-            Call ThermHeatDetail.CreateHeatArea(Poly220, Material_Erdreich_9, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly220, Material_Erdreich_9, , eMeshDensity.Low)
 
             Dim Poly221 As New Poly2
             Poly221.AddPoint(Punkt(130))
@@ -164,7 +164,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly11.AddPoint(Punkt(57))
             Poly11.AddPoint(Punkt(58))
             Poly11.AddPoint(Punkt(59))
-            Call ThermHeatDetail.CreateHeatArea(Poly11, Material_Daemmung_6, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly11, Material_Daemmung_6, , eMeshDensity.Low)
 
             Dim Poly12 As New Poly2
             Poly12.AddPoint(Punkt(62))
@@ -173,21 +173,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly12.AddPoint(Punkt(65))
             Poly12.AddPoint(Punkt(66))
             Poly12.AddPoint(Punkt(67))
-            Call ThermHeatDetail.CreateHeatArea(Poly12, Material_Daemmung_6, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly12, Material_Daemmung_6, , eMeshDensity.Low)
 
             Dim Poly15 As New Poly2
             Poly15.AddPoint(Punkt(70))
             Poly15.AddPoint(Punkt(71))
             Poly15.AddPoint(Punkt(75))
             Poly15.AddPoint(Punkt(74))
-            Call ThermHeatDetail.CreateHeatArea(Poly15, Material_Luft_14, , eMeshDensity.tenuous)
+            Call ThermHeatDetail.CreateHeatArea(Poly15, Material_Luft_14, , eMeshDensity.High)
 
             Dim Poly16 As New Poly2
             Poly16.AddPoint(Punkt(72))
             Poly16.AddPoint(Punkt(73))
             Poly16.AddPoint(Punkt(77))
             Poly16.AddPoint(Punkt(76))
-            Call ThermHeatDetail.CreateHeatArea(Poly16, Material_Beton_10, , eMeshDensity.tenuous)
+            Call ThermHeatDetail.CreateHeatArea(Poly16, Material_Beton_10, , eMeshDensity.High)
 
             Dim Poly17 As New Poly2
             Poly17.AddPoint(Punkt(80))
@@ -196,7 +196,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly17.AddPoint(Punkt(85))
             Poly17.AddPoint(Punkt(86))
             Poly17.AddPoint(Punkt(87))
-            Call ThermHeatDetail.CreateHeatArea(Poly17, Material_Erdreich_9, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly17, Material_Erdreich_9, , eMeshDensity.Low)
 
             Dim Poly18 As New Poly2
             Poly18.AddPoint(Punkt(90))
@@ -205,7 +205,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly18.AddPoint(Punkt(83))
             Poly18.AddPoint(Punkt(88))
             Poly18.AddPoint(Punkt(89))
-            Call ThermHeatDetail.CreateHeatArea(Poly18, Material_Erdreich_9, , eMeshDensity.gross)
+            Call ThermHeatDetail.CreateHeatArea(Poly18, Material_Erdreich_9, , eMeshDensity.Low)
 
             Dim Poly110 As New Poly2
             Poly110.AddPoint(Punkt(95))
@@ -222,7 +222,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly111.AddPoint(Punkt(153))
             ' Index 0 of the selectors is used only here; the selector loop in
             ' Detail_102001_Setzen starts at 1.
-            Call ThermHeatDetail.CreateHeatArea(Poly111, Auswahl_Material(0).AecMaterial, True, eMeshDensity.tenuous)
+            Call ThermHeatDetail.CreateHeatArea(Poly111, Auswahl_Material(0).AecMaterial, True, eMeshDensity.High)
 
             Dim Poly112 As New Poly2
             Poly112.AddPoint(Punkt(82))
@@ -233,26 +233,26 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly112.AddPoint(Punkt(52))
             ' The outer boundary is an open polyline along the exposed faces, and its point order
             ' sets the path the condition follows.
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.outside, Poly112, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Aussen, Poly112, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Poly113 As New Poly2
             Poly113.AddPoint(Punkt(23))
             Poly113.AddPoint(Punkt(1))
             ' The inner boundary is split at Punkt(1) into two segments, one per leg of the
             ' corner, both with the same condition set.
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.inside, Poly113, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Innen, Poly113, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly114 As New Poly2
             Poly114.AddPoint(Punkt(1))
             Poly114.AddPoint(Punkt(3))
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.inside, Poly114, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Innen, Poly114, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly115 As New Poly2
             Poly115.AddPoint(Punkt(103))
             Poly115.AddPoint(Punkt(60))
             ' Two different unheated sets are used: Unbeheizt_3 here, and Unbeheizt_2 on the next
             ' polyline, which starts where this one ends at Punkt(60).
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.free, Poly115, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Unbeheizt, Poly115, RB_Unbeheizt_3_Farbe, RB_Unbeheizt_3_Text, RB_Unbeheizt_3_Psi_Temp, RB_Unbeheizt_3_Psi_Rs, RB_Unbeheizt_3_f_Temp, RB_Unbeheizt_3_f_Rs)
 
             Dim Poly116 As New Poly2
             Poly116.AddPoint(Punkt(60))
@@ -261,7 +261,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly116.AddPoint(Punkt(65))
             Poly116.AddPoint(Punkt(64))
             Poly116.AddPoint(Punkt(63))
-            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.free, Poly116, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
+            Call ThermHeatDetail.CreateHeatBoundary(BoundaryType.Unbeheizt, Poly116, RB_Unbeheizt_2_Farbe, RB_Unbeheizt_2_Text, RB_Unbeheizt_2_Psi_Temp, RB_Unbeheizt_2_Psi_Rs, RB_Unbeheizt_2_f_Temp, RB_Unbeheizt_2_f_Rs)
 
             'U-Wertlänge eintragen
             Call ThermHeatDetail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
@@ -270,9 +270,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Berechnung--------------------------------------------------------------------------------------------------------------------------------
             Select Case Berechnungsart
                 Case 0, 1
-                    ThermHeatDetail.CalculationType = eCalculationType.psiValue
+                    ThermHeatDetail.CalculationType = eCalculationType.AWG
                 Case 2
-                    ThermHeatDetail.CalculationType = eCalculationType.fRSI
+                    ThermHeatDetail.CalculationType = eCalculationType.ThermComplete
             End Select
 
             'Maßkette einfügen ------------------------------------------------------------------------------------------------------------------------------------

@@ -298,7 +298,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_1.AddPoint(Punkt(6))
             Polygon_1.AddPoint(Punkt(9))
             Polygon_1.AddPoint(Punkt(3))
-            Detail.CreateHeatArea(Polygon_1, Material_1, False, CyPsiTherm.eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Polygon_1, Material_1, False, CyPsiTherm.eMeshDensity.Normal, False)
 
             'Bereich Dämmung innen
             Dim Polygon_10 As New CyMath.Geo2D.Poly2
@@ -306,7 +306,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_10.AddPoint(Punkt(2))
             Polygon_10.AddPoint(Punkt(8))
             Polygon_10.AddPoint(Punkt(5))
-            Detail.CreateHeatArea(Polygon_10, Material_2, False, CyPsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Polygon_10, Material_2, False, CyPsiTherm.eMeshDensity.Coarse, False)
             Call Daemmung_einfuegen(Detail, Punkt(1), Punkt(2), Punkt(5))
 
             Dim Polygon_2 As New CyMath.Geo2D.Poly2
@@ -314,7 +314,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_2.AddPoint(Punkt(8))
             Polygon_2.AddPoint(Punkt(4))
             Polygon_2.AddPoint(Punkt(9))
-            Detail.CreateHeatArea(Polygon_2, Material_3, False, CyPsiTherm.eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Polygon_2, Material_3, False, CyPsiTherm.eMeshDensity.Normal, False)
             Call Daemmung_einfuegen(Detail, Punkt(8), Punkt(4), Punkt(10))
             Call Daemmung_einfuegen(Detail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -325,7 +325,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_11.AddPoint(Punkt(54))
             Polygon_11.AddPoint(Punkt(55))
             Polygon_11.AddPoint(Punkt(56))
-            Detail.CreateHeatArea(Polygon_11, Material_4, False, CyPsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Polygon_11, Material_4, False, CyPsiTherm.eMeshDensity.Fine, False)
 
             Dim Polygon_12 As New CyMath.Geo2D.Poly2
             Polygon_12.AddPoint(Punkt(50))
@@ -335,21 +335,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_12.AddPoint(Punkt(58))
             Polygon_12.AddPoint(Punkt(59))
             Polygon_12.AddPoint(Punkt(60))
-            Detail.CreateHeatArea(Polygon_12, Material_9, True, CyPsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Polygon_12, Material_9, True, CyPsiTherm.eMeshDensity.Fine, False)
 
             Dim Polygon_13 As New CyMath.Geo2D.Poly2
             Polygon_13.AddPoint(Punkt(20))
             Polygon_13.AddPoint(Punkt(21))
             Polygon_13.AddPoint(Punkt(22))
             Polygon_13.AddPoint(Punkt(23))
-            Detail.CreateHeatArea(Polygon_13, Material_6, False, CyPsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Polygon_13, Material_6, False, CyPsiTherm.eMeshDensity.Fine, False)
 
             Dim Polygon_14 As New CyMath.Geo2D.Poly2
             Polygon_14.AddPoint(Punkt(30))
             Polygon_14.AddPoint(Punkt(31))
             Polygon_14.AddPoint(Punkt(32))
             Polygon_14.AddPoint(Punkt(33))
-            Detail.CreateHeatArea(Polygon_14, Material_7, False, CyPsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Polygon_14, Material_7, False, CyPsiTherm.eMeshDensity.Fine, False)
             Call Daemmung_einfuegen(Detail, Punkt(30), Punkt(33), Punkt(31))
 
             Dim Polygon_15 As New CyMath.Geo2D.Poly2
@@ -357,14 +357,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_15.AddPoint(Punkt(41))
             Polygon_15.AddPoint(Punkt(42))
             Polygon_15.AddPoint(Punkt(43))
-            Detail.CreateHeatArea(Polygon_15, Material_8, False, CyPsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Polygon_15, Material_8, False, CyPsiTherm.eMeshDensity.Coarse, False)
 
             Dim Polygon_16 As New CyMath.Geo2D.Poly2
             Polygon_16.AddPoint(Punkt(70))
             Polygon_16.AddPoint(Punkt(71))
             Polygon_16.AddPoint(Punkt(72))
             Polygon_16.AddPoint(Punkt(73))
-            Detail.CreateHeatArea(Polygon_16, Material_5, False, CyPsiTherm.eMeshDensity.middle, False)
+            Detail.CreateHeatArea(Polygon_16, Material_5, False, CyPsiTherm.eMeshDensity.Normal, False)
             Call Daemmung_einfuegen(Detail, Punkt(70), Punkt(73), Punkt(71))
 
             'Zeichnen der Randbedingungen
@@ -379,20 +379,20 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_B_10.AddPoint(Punkt(42))
             ' The six RB values of each boundary are passed in the same order: colour, text, Psi
             ' temperature, Psi Rs, f temperature, f Rs.
-            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.outside, Polygon_B_10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.AirTemperature, Polygon_B_10, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' Randbedingung innen definieren
             Dim Polygon_B_20 As New CyMath.Geo2D.Poly2
             ' This runs down the inner wall face x = 0, from the top of the wall to the floor
             ' corner.
             Polygon_B_20.AddPoint(Punkt(23))
             Polygon_B_20.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.inside, Polygon_B_20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.ConstantHeatFlux, Polygon_B_20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             ' Randbedingung Beheizt definieren
             Dim Polygon_B_30 As New CyMath.Geo2D.Poly2
             ' This runs along the floor surface y = 0, from the inner corner to the right edge.
             Polygon_B_30.AddPoint(Punkt(1))
             Polygon_B_30.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.inside, Polygon_B_30, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.ConstantHeatFlux, Polygon_B_30, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
             ' Randbedingung Erdreich definieren
             Dim Polygon_B_40 As New CyMath.Geo2D.Poly2
             ' The path runs along the lower edge at depth 0.8 to x = 0, then up to the underside
@@ -401,7 +401,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_B_40.AddPoint(Punkt(56))
             Polygon_B_40.AddPoint(Punkt(51))
             Polygon_B_40.AddPoint(Punkt(50))
-            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.earth, Polygon_B_40, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            Detail.CreateHeatBoundary(CyPsiTherm.BoundaryType.Ground, Polygon_B_40, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             'U-Wert-Abschnitte definieren
             Detail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1.0#)
@@ -413,11 +413,11 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' 2 leaves CalculationType as the view created it.
                 Case 0, 1
                     ' Unterscheidungstyp ist Psi-Wert - Berechnungsergebnis ohne Temperatur
-                    Detail.CalculationType = CyPsiTherm.eCalculationType.psiValue
+                    Detail.CalculationType = CyPsiTherm.eCalculationType.PsiWert
 
                 Case 2
                     ' Unterscheidungstyp ist f-Wert, Ermittlung f_Temp - Berechnungsergebnis ohne Temperatur
-                    Detail.CalculationType = CyPsiTherm.eCalculationType.fRSI
+                    Detail.CalculationType = CyPsiTherm.eCalculationType.f_Temp
 
             End Select
 

@@ -50,13 +50,13 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyStahlbeton.AddPoint(Punkt(6))       'Außen oben
             PolyStahlbeton.AddPoint(Punkt(9))       'Innen oben
             PolyStahlbeton.AddPoint(Punkt(3))       'Innen unten
-            PsiDetail.CreateHeatArea(PolyStahlbeton, Beton, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(PolyStahlbeton, Beton, False, eMeshDensity.Normal, False)
             Dim PolyDaemmung1 As New Poly2         'Poly2 für Dämmung- 6cm
             PolyDaemmung1.AddPoint(Punkt(1))       'Außen unten
             PolyDaemmung1.AddPoint(Punkt(2))       'Außen oben
             PolyDaemmung1.AddPoint(Punkt(8))       'Innen oben
             PolyDaemmung1.AddPoint(Punkt(5))       'Innen unten
-            PsiDetail.CreateHeatArea(PolyDaemmung1, Estrich, False, eMeshDensity.gross, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung1, Estrich, False, eMeshDensity.Coarse, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
@@ -65,7 +65,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung2.AddPoint(Punkt(8))       'Außen oben
             PolyDaemmung2.AddPoint(Punkt(4))       'Innen oben
             PolyDaemmung2.AddPoint(Punkt(9))       'Innen unten
-            PsiDetail.CreateHeatArea(PolyDaemmung2, Estrich2, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung2, Estrich2, False, eMeshDensity.Normal, False)
             Daemmung_einfuegen(PsiDetail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(PsiDetail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -76,14 +76,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyLuft1.AddPoint(Punkt(53))
 
 
-            PsiDetail.CreateHeatArea(PolyLuft1, Trennwand, False, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(PolyLuft1, Trennwand, False, eMeshDensity.VeryFine, False)
             Dim PolyLuft2 As New Poly2
             PolyLuft2.AddPoint(Punkt(30))
             PolyLuft2.AddPoint(Punkt(31))
             PolyLuft2.AddPoint(Punkt(32))
             PolyLuft2.AddPoint(Punkt(33))
             Dim Luft As IAECMaterial = Auswahl_Material(0).AecMaterial
-            PsiDetail.CreateHeatArea(PolyLuft2, Luft, True, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(PolyLuft2, Luft, True, eMeshDensity.VeryFine, False)
 
             Dim PolyLuft3 As New Poly2
             PolyLuft3.AddPoint(Punkt(40))
@@ -92,14 +92,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyLuft3.AddPoint(Punkt(43))
             PolyLuft3.AddPoint(Punkt(44))
             PolyLuft3.AddPoint(Punkt(45))
-            PsiDetail.CreateHeatArea(PolyLuft3, Luft, True, eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(PolyLuft3, Luft, True, eMeshDensity.VeryFine, False)
 
             Dim Yton As New Poly2                                  'Poly3 für Luftschicht Stahlbecke
             Yton.AddPoint(Punkt(20))
             Yton.AddPoint(Punkt(21))
             Yton.AddPoint(Punkt(22))
             Yton.AddPoint(Punkt(23))
-            PsiDetail.CreateHeatArea(Yton, Kellerfenster, False, eMeshDensity.veryTenuous, True)
+            PsiDetail.CreateHeatArea(Yton, Kellerfenster, False, eMeshDensity.VeryFine, True)
 
 
             Dim PolyDaemmung3 As New Poly2                  'Poly4 für Dämmung Kellerwand
@@ -108,7 +108,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung3.AddPoint(Punkt(62))
             PolyDaemmung3.AddPoint(Punkt(63))
 
-            PsiDetail.CreateHeatArea(PolyDaemmung3, XPS, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung3, XPS, False, eMeshDensity.Normal, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(60), Punkt(61), Punkt(63))
             Dim PolyDaemmung4 As New Poly2                  'Poly4 für Dämmung Kellerwand
@@ -116,7 +116,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung4.AddPoint(Punkt(71))
             PolyDaemmung4.AddPoint(Punkt(72))
             PolyDaemmung4.AddPoint(Punkt(73))
-            PsiDetail.CreateHeatArea(PolyDaemmung4, XPS, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung4, XPS, False, eMeshDensity.Normal, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(70), Punkt(73), Punkt(71))
             Dim PolyDaemmung5 As New Poly2                  'Poly5 für AussenDaemmung
@@ -124,7 +124,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung5.AddPoint(Punkt(81))
             PolyDaemmung5.AddPoint(Punkt(82))
             PolyDaemmung5.AddPoint(Punkt(83))
-            PsiDetail.CreateHeatArea(PolyDaemmung5, XPS, False, eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(PolyDaemmung5, XPS, False, eMeshDensity.Normal, False)
 
             Daemmung_einfuegen(PsiDetail, Punkt(80), Punkt(83), Punkt(81))
 
@@ -144,19 +144,19 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly2RB.AddPoint(Punkt(23))
             Poly2RB.AddPoint(Punkt(1))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.adiabat, Poly2RB, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Closed, Poly2RB, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Poly3RB As New Poly2 ' Poly fuer RB_Innen_3_gruen
             Poly3RB.AddPoint(Punkt(1))
             Poly3RB.AddPoint(Punkt(3))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.adiabat, Poly3RB, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Closed, Poly3RB, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim PolyErdreichRB As New Poly2 'Poly fuer RB_Erdreich_1
             PolyErdreichRB.AddPoint(Punkt(72))
             PolyErdreichRB.AddPoint(Punkt(63))
 
-            PsiDetail.CreateHeatBoundary(BoundaryType.earth, PolyErdreichRB, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.Soil, PolyErdreichRB, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
             ' Only indices 1 and 2 of Wirkungslaenge are used.
             PsiDetail.CreateUValueSection(Punkt(100), Punkt(101), "U1", Wirkungslaenge(1), 1.0)
@@ -166,9 +166,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' leaves the calculation type as the view was created.
             Select Case CalcType
                 Case 0, 1
-                    PsiDetail.CalculationType = eCalculationType.psiValue
+                    PsiDetail.CalculationType = eCalculationType.psi
                 Case 2
-                    PsiDetail.CalculationType = eCalculationType.fRSI
+                    PsiDetail.CalculationType = eCalculationType.psi_und_Bewertung
             End Select
 
             ' Dimension chains are drawn only for types 0 and 1, so type 2 gets no dimensions.

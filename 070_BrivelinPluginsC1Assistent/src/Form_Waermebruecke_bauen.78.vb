@@ -68,14 +68,14 @@ Partial Public Class Form_Waermebruecke_bauen
             polyEstrich.AddPoint(Punkt(3))
             ' Each corner is given by the shared Punkt entry, so neighbouring areas meet on
             ' exactly the same vertices.
-            Detail.CreateHeatArea(polyEstrich, Estrich, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(polyEstrich, Estrich, False, eMeshDensity.COARSE, False)
 
             Dim polyStahlbeton1 As New Poly2
             polyStahlbeton1.AddPoint(Punkt(1))
             polyStahlbeton1.AddPoint(Punkt(2))
             polyStahlbeton1.AddPoint(Punkt(8))
             polyStahlbeton1.AddPoint(Punkt(5))
-            Detail.CreateHeatArea(polyStahlbeton1, Dammung, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(polyStahlbeton1, Dammung, False, eMeshDensity.AUTO, False)
 
             Daemmung_einfuegen(Detail, Punkt(1), Punkt(2), Punkt(5))
 
@@ -84,7 +84,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyStahlbeton2.AddPoint(Punkt(8))
             polyStahlbeton2.AddPoint(Punkt(4))
             polyStahlbeton2.AddPoint(Punkt(9))
-            Detail.CreateHeatArea(polyStahlbeton2, Stahlbeton, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(polyStahlbeton2, Stahlbeton, False, eMeshDensity.COARSE, False)
 
             Daemmung_einfuegen(Detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(Detail, Punkt(7), Punkt(10), Punkt(9))
@@ -94,7 +94,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyStahlbeton.AddPoint(Punkt(21))
             polyStahlbeton.AddPoint(Punkt(22))
             polyStahlbeton.AddPoint(Punkt(23))
-            Detail.CreateHeatArea(polyStahlbeton, Mauerwerk_YTONG_WM, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(polyStahlbeton, Mauerwerk_YTONG_WM, False, eMeshDensity.AUTO, False)
 
             Dim polyFenster As New Poly2
             polyFenster.AddPoint(Punkt(30))
@@ -103,7 +103,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyFenster.AddPoint(Punkt(33))
             ' Thin layers get SUPERFINE meshing, and the large slab and wall areas stay COARSE or
             ' AUTO.
-            Detail.CreateHeatArea(polyFenster, Fenster_Flaeche, False, eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(polyFenster, Fenster_Flaeche, False, eMeshDensity.SUPERFINE, False)
 
             Dim polyMauerwerk_Dicke_30 As New Poly2
             polyMauerwerk_Dicke_30.AddPoint(Punkt(34))
@@ -112,7 +112,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyMauerwerk_Dicke_30.AddPoint(Punkt(37))
             polyMauerwerk_Dicke_30.AddPoint(Punkt(38))
             polyMauerwerk_Dicke_30.AddPoint(Punkt(39))
-            Detail.CreateHeatArea(polyMauerwerk_Dicke_30, unbekannt, False, eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(polyMauerwerk_Dicke_30, unbekannt, False, eMeshDensity.SUPERFINE, False)
             Daemmung_einfuegen(Detail, Punkt(37), Punkt(38), Punkt(36))
             Daemmung_einfuegen(Detail, Punkt(39), Punkt(34), Punkt(35))
 
@@ -123,7 +123,7 @@ Partial Public Class Form_Waermebruecke_bauen
             polyDaemmung.AddPoint(Punkt(43))
             polyDaemmung.AddPoint(Punkt(44))
             polyDaemmung.AddPoint(Punkt(45))
-            Detail.CreateHeatArea(polyDaemmung, Stahlbeton_2, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(polyDaemmung, Stahlbeton_2, False, eMeshDensity.AUTO, False)
 
             Dim polyLuft_Dicke_30 As New poly2
             polyLuft_Dicke_30.AddPoint(Punkt(60))
@@ -132,42 +132,42 @@ Partial Public Class Form_Waermebruecke_bauen
             polyLuft_Dicke_30.AddPoint(Punkt(63))
             polyLuft_Dicke_30.AddPoint(Punkt(64))
             polyLuft_Dicke_30.AddPoint(Punkt(65))
-            Detail.CreateHeatArea(polyLuft_Dicke_30, Mauerwerk_YTONG_WM, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(polyLuft_Dicke_30, Mauerwerk_YTONG_WM, False, eMeshDensity.AUTO, False)
 
             Dim polyKlinker As New Poly2
             polyKlinker.AddPoint(Punkt(70))
             polyKlinker.AddPoint(Punkt(71))
             polyKlinker.AddPoint(Punkt(72))
             polyKlinker.AddPoint(Punkt(73))
-            Detail.CreateHeatArea(polyKlinker, unbekannt_2, False, eMeshDensity.gross, True)
+            Detail.CreateHeatArea(polyKlinker, unbekannt_2, False, eMeshDensity.COARSE, True)
 
             Dim polyDaemmung1 As New Poly2
             polyDaemmung1.AddPoint(Punkt(80))
             polyDaemmung1.AddPoint(Punkt(81))
             polyDaemmung1.AddPoint(Punkt(84))
             polyDaemmung1.AddPoint(Punkt(85))
-            Detail.CreateHeatArea(polyDaemmung1, Fenster_Flaeche, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(polyDaemmung1, Fenster_Flaeche, False, eMeshDensity.COARSE, False)
 
             Dim polyDaemmung2 As New Poly2
             polyDaemmung2.AddPoint(Punkt(81))
             polyDaemmung2.AddPoint(Punkt(82))
             polyDaemmung2.AddPoint(Punkt(83))
             polyDaemmung2.AddPoint(Punkt(84))
-            Detail.CreateHeatArea(polyDaemmung2, Putz_2, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(polyDaemmung2, Putz_2, False, eMeshDensity.COARSE, False)
 
             Dim polyMauerwerk_Dicke_24 As New Poly2
             polyMauerwerk_Dicke_24.AddPoint(Punkt(100))
             polyMauerwerk_Dicke_24.AddPoint(Punkt(101))
             polyMauerwerk_Dicke_24.AddPoint(Punkt(102))
             polyMauerwerk_Dicke_24.AddPoint(Punkt(103))
-            Detail.CreateHeatArea(polyMauerwerk_Dicke_24, Putz, False, eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(polyMauerwerk_Dicke_24, Putz, False, eMeshDensity.SUPERFINE, False)
 
             Dim polyLuft_Dicke_24 As New poly2
             polyLuft_Dicke_24.AddPoint(Punkt(130))
             polyLuft_Dicke_24.AddPoint(Punkt(131))
             polyLuft_Dicke_24.AddPoint(Punkt(132))
             polyLuft_Dicke_24.AddPoint(Punkt(133))
-            Detail.CreateHeatArea(polyLuft_Dicke_24, Fenster_Flaeche, False, eMeshDensity.gross, False)
+            Detail.CreateHeatArea(polyLuft_Dicke_24, Fenster_Flaeche, False, eMeshDensity.COARSE, False)
 
 
             'Linien
@@ -178,7 +178,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Aussen1.AddPoint(Punkt(43))
             Aussen1.AddPoint(Punkt(42))
             Aussen1.AddPoint(Punkt(41))
-            Detail.CreateHeatBoundary(BoundaryType.outside, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.Aussen, Aussen1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
                     RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, _
                     RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
@@ -187,21 +187,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Dim Innen2 As New Poly2
             Innen2.AddPoint(Punkt(23))
             Innen2.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                     RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
                     RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen2_1 As New Poly2
             Innen2_1.AddPoint(Punkt(1))
             Innen2_1.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
             RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Innen3 As New Poly2
             Innen3.AddPoint(Punkt(103))
             Innen3.AddPoint(Punkt(60))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                 RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
                 RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -210,7 +210,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Innen3_2.AddPoint(Punkt(65))
             Innen3_2.AddPoint(Punkt(64))
             Innen3_2.AddPoint(Punkt(73))
-            Detail.CreateHeatBoundary(BoundaryType.inside, Innen3_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            Detail.CreateHeatBoundary(BoundaryType.Innen, Innen3_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
                     RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, _
                     RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
@@ -222,10 +222,10 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Berechnungsart
 
                 Case 0, 1
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.TemperaturOnly
 
                 Case 2
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.TemperaturAndUValue
 
             End Select
 

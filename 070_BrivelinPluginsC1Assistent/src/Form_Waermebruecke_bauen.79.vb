@@ -91,14 +91,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyA.AddPoint(Punkt(3))
             ' Each area's polygon reuses corner points of its neighbours, so adjacent areas meet
             ' on identical coordinates.
-            psiThermPsiDetail.CreateHeatArea(PolyA, aecMaterial_Estrich, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiThermPsiDetail.CreateHeatArea(PolyA, aecMaterial_Estrich, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Medium, False)
 
             Dim PolyC As New Poly2
             PolyC.AddPoint(Punkt(1))
             PolyC.AddPoint(Punkt(2))
             PolyC.AddPoint(Punkt(8))
             PolyC.AddPoint(Punkt(5))
-            psiThermPsiDetail.CreateHeatArea(PolyC, aecMaterial_Daemmung, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiThermPsiDetail.CreateHeatArea(PolyC, aecMaterial_Daemmung, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Low, False)
 
             Daemmung_einfuegen(psiThermPsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
@@ -107,7 +107,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyB.AddPoint(Punkt(8))
             PolyB.AddPoint(Punkt(4))
             PolyB.AddPoint(Punkt(9))
-            psiThermPsiDetail.CreateHeatArea(PolyB, aecMaterial_Ziegel, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiThermPsiDetail.CreateHeatArea(PolyB, aecMaterial_Ziegel, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Medium, False)
 
             Daemmung_einfuegen(psiThermPsiDetail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(psiThermPsiDetail, Punkt(7), Punkt(10), Punkt(9))
@@ -117,21 +117,21 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyG.AddPoint(Punkt(21))
             PolyG.AddPoint(Punkt(22))
             PolyG.AddPoint(Punkt(23))
-            psiThermPsiDetail.CreateHeatArea(PolyG, aecMaterial_Mauerwerk_Ytong, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiThermPsiDetail.CreateHeatArea(PolyG, aecMaterial_Mauerwerk_Ytong, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Low, False)
 
             Dim PolyD As New Poly2
             PolyD.AddPoint(Punkt(30))
             PolyD.AddPoint(Punkt(31))
             PolyD.AddPoint(Punkt(32))
             PolyD.AddPoint(Punkt(33))
-            psiThermPsiDetail.CreateHeatArea(PolyD, aecMaterial_Mauerwerk_Multipor, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiThermPsiDetail.CreateHeatArea(PolyD, aecMaterial_Mauerwerk_Multipor, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.High, False)
 
             Dim PolyE As New Poly2
             PolyE.AddPoint(Punkt(40))
             PolyE.AddPoint(Punkt(41))
             PolyE.AddPoint(Punkt(42))
             PolyE.AddPoint(Punkt(43))
-            psiThermPsiDetail.CreateHeatArea(PolyE, aecMaterial_Sumpfkalkputz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiThermPsiDetail.CreateHeatArea(PolyE, aecMaterial_Sumpfkalkputz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Low, False)
 
             Dim PolyF As New Poly2
             PolyF.AddPoint(Punkt(50))
@@ -142,7 +142,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyF.AddPoint(Punkt(55))
             ' PolyE and PolyF get the same material, but they are separate areas with separate
             ' outlines.
-            psiThermPsiDetail.CreateHeatArea(PolyF, aecMaterial_Sumpfkalkputz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiThermPsiDetail.CreateHeatArea(PolyF, aecMaterial_Sumpfkalkputz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Low, False)
 
             Dim PolyH As New Poly2
             PolyH.AddPoint(Punkt(60))
@@ -151,7 +151,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyH.AddPoint(Punkt(63))
             PolyH.AddPoint(Punkt(64))
             PolyH.AddPoint(Punkt(65))
-            psiThermPsiDetail.CreateHeatArea(PolyH, aecMaterial_Mauerwerk_Ytong, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiThermPsiDetail.CreateHeatArea(PolyH, aecMaterial_Mauerwerk_Ytong, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Low, False)
 
 
             Dim PolyI As New Poly2
@@ -160,7 +160,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyI.AddPoint(Punkt(72))
             PolyI.AddPoint(Punkt(73))
             ' This is the only area created with True as the last argument.
-            psiThermPsiDetail.CreateHeatArea(PolyI, aecMaterial_Sumpfkalkputz_Wand, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle, True)
+            psiThermPsiDetail.CreateHeatArea(PolyI, aecMaterial_Sumpfkalkputz_Wand, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Medium, True)
 
             Dim PolyJ As New Poly2
             PolyJ.AddPoint(Punkt(80))
@@ -171,7 +171,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyJ.AddPoint(Punkt(85))
             PolyJ.AddPoint(Punkt(86))
             PolyJ.AddPoint(Punkt(87))
-            psiThermPsiDetail.CreateHeatArea(PolyJ, aecMaterial_Mauerwerk_Multipor, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiThermPsiDetail.CreateHeatArea(PolyJ, aecMaterial_Mauerwerk_Multipor, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Medium, False)
 
             ' PolyK runs along edge 87-86 in the opposite order to PolyJ. The two areas share that
             ' edge exactly.
@@ -180,7 +180,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyK.AddPoint(Punkt(86))
             PolyK.AddPoint(Punkt(89))
             PolyK.AddPoint(Punkt(88))
-            psiThermPsiDetail.CreateHeatArea(PolyK, aecMaterial_Stahlbeton, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiThermPsiDetail.CreateHeatArea(PolyK, aecMaterial_Stahlbeton, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Medium, False)
 
             Daemmung_einfuegen(psiThermPsiDetail, Punkt(89), Punkt(88), Punkt(86))
 
@@ -190,35 +190,35 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyL.AddPoint(Punkt(89))
             PolyL.AddPoint(Punkt(85))
             PolyL.AddPoint(Punkt(84))
-            psiThermPsiDetail.CreateHeatArea(PolyL, aecMaterial_Material_8, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiThermPsiDetail.CreateHeatArea(PolyL, aecMaterial_Material_8, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Medium, False)
 
             Dim PolyM As New Poly2
             PolyM.AddPoint(Punkt(100))
             PolyM.AddPoint(Punkt(101))
             PolyM.AddPoint(Punkt(102))
             PolyM.AddPoint(Punkt(103))
-            psiThermPsiDetail.CreateHeatArea(PolyM, aecMaterial_Putz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            psiThermPsiDetail.CreateHeatArea(PolyM, aecMaterial_Putz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.High, False)
 
             Dim PolyN As New Poly2
             PolyN.AddPoint(Punkt(140))
             PolyN.AddPoint(Punkt(141))
             PolyN.AddPoint(Punkt(142))
             PolyN.AddPoint(Punkt(143))
-            psiThermPsiDetail.CreateHeatArea(PolyN, aecMaterial_Sumpfkalkputz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiThermPsiDetail.CreateHeatArea(PolyN, aecMaterial_Sumpfkalkputz, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Low, False)
 
             Dim PolyO As New Poly2
             PolyO.AddPoint(Punkt(130))
             PolyO.AddPoint(Punkt(131))
             PolyO.AddPoint(Punkt(132))
             PolyO.AddPoint(Punkt(133))
-            psiThermPsiDetail.CreateHeatArea(PolyO, aecMaterial_Mauerwerk_Multipor, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.middle, False)
+            psiThermPsiDetail.CreateHeatArea(PolyO, aecMaterial_Mauerwerk_Multipor, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Medium, False)
 
             Dim PolyP As New Poly2
             PolyP.AddPoint(Punkt(120))
             PolyP.AddPoint(Punkt(121))
             PolyP.AddPoint(Punkt(122))
             PolyP.AddPoint(Punkt(123))
-            psiThermPsiDetail.CreateHeatArea(PolyP, aecMaterial_Stahlbeton, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            psiThermPsiDetail.CreateHeatArea(PolyP, aecMaterial_Stahlbeton, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Low, False)
 
             Daemmung_einfuegen(psiThermPsiDetail, Punkt(120), Punkt(123), Punkt(121))
 
@@ -232,32 +232,32 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRB1.AddPoint(Punkt(53))
             PolyRB1.AddPoint(Punkt(52))
             PolyRB1.AddPoint(Punkt(42))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, PolyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_Boundary, PolyRB1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim PolyRB2 As New Poly2
             ' PolyRB2 and PolyRB3 meet at Punkt(1), so the heated boundary turns the corner
             ' without a gap.
             PolyRB2.AddPoint(Punkt(23))
             PolyRB2.AddPoint(Punkt(1))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRB3 As New Poly2
             PolyRB3.AddPoint(Punkt(1))
             PolyRB3.AddPoint(Punkt(3))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRB4 As New Poly2
             ' PolyRB4 and PolyRB5 share Punkt(60) in the same way for the room below the slab.
             PolyRB4.AddPoint(Punkt(103))
             PolyRB4.AddPoint(Punkt(60))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRB5 As New Poly2
             PolyRB5.AddPoint(Punkt(60))
             PolyRB5.AddPoint(Punkt(65))
             PolyRB5.AddPoint(Punkt(64))
             PolyRB5.AddPoint(Punkt(73))
-            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, PolyRB5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiThermPsiDetail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.Type_HeatFlow, PolyRB5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U1 uses Wirkungslaenge(1) and U2 uses Wirkungslaenge(2). Both are set by the
             ' dimension routine together with the points.
@@ -270,9 +270,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other calculation type leaves CalculationType at whatever the view already had.
             Select Case intCalcType
                 Case 0, 1
-                    psiThermPsiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    psiThermPsiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.f_Rsi_Tsi
                 Case 2
-                    psiThermPsiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    psiThermPsiDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.f_RSI
             End Select
 
             ' Masskette einfügen

@@ -47,7 +47,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Points are added in order around each area's outline, and swapping two of them
                 ' gives crossing edges. Neighbouring areas reuse the same Punkt entries at shared
                 ' corners, so their edges meet without gaps.
-                .CreateHeatArea(BW_1, Material_BW_1, False, eMeshDensity.gross, False)
+                .CreateHeatArea(BW_1, Material_BW_1, False, eMeshDensity.Low, False)
 
                 Dim BW_2 As Poly2 = New Poly2
                 With BW_2
@@ -57,7 +57,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     .AddPoint(Punkt(5))
                 End With
                 Dim Material_BW_2 As IAECMaterial = Auswahl_Material(2).AecMaterial
-                .CreateHeatArea(BW_2, Material_BW_2, False, eMeshDensity.middle, False)
+                .CreateHeatArea(BW_2, Material_BW_2, False, eMeshDensity.Medium, False)
 
                 Select Case Detail_1_Ausfuehrung
                     Case 0, 1
@@ -70,7 +70,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(4))
                         End With
                         Dim Material_BW_3 As IAECMaterial = Auswahl_Material(5).AecMaterial
-                        .CreateHeatArea(BW_3, Material_BW_3, False, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_3, Material_BW_3, False, eMeshDensity.Medium, False)
 
                         Dim BW_4 As Poly2 = New Poly2
                         With BW_4
@@ -82,7 +82,7 @@ Partial Public Class Form_Waermebruecke_bauen
                         Dim Material_BW_4 As IAECMaterial = Auswahl_Material(0).AecMaterial
                         ' In the shown calls, only areas using selector 0 pass True as the third
                         ' argument: BW_4, BW_6 and BW_8 here, and BW_9 in variant 2.
-                        .CreateHeatArea(BW_4, Material_BW_4, True, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_4, Material_BW_4, True, eMeshDensity.Medium, False)
 
                         Dim BW_5 As Poly2 = New Poly2
                         With BW_5
@@ -92,7 +92,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(11))
                         End With
                         Dim Material_BW_5 As IAECMaterial = Auswahl_Material(5).AecMaterial
-                        .CreateHeatArea(BW_5, Material_BW_5, False, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_5, Material_BW_5, False, eMeshDensity.Medium, False)
 
                         Dim BW_6 As Poly2 = New Poly2
                         With BW_6
@@ -102,7 +102,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(13))
                         End With
                         Dim Material_BW_6 As IAECMaterial = Auswahl_Material(0).AecMaterial
-                        .CreateHeatArea(BW_6, Material_BW_6, True, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_6, Material_BW_6, True, eMeshDensity.Medium, False)
 
                         Dim BW_7 As Poly2 = New Poly2
                         With BW_7
@@ -111,7 +111,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(9))
                         End With
                         Dim Material_BW_7 As IAECMaterial = Auswahl_Material(5).AecMaterial
-                        .CreateHeatArea(BW_7, Material_BW_7, False, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_7, Material_BW_7, False, eMeshDensity.Medium, False)
 
                         Dim BW_8 As Poly2 = New Poly2
                         With BW_8
@@ -127,7 +127,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(7))
                         End With
                         Dim Material_BW_8 As IAECMaterial = Auswahl_Material(0).AecMaterial
-                        .CreateHeatArea(BW_8, Material_BW_8, True, eMeshDensity.tenuous, False)
+                        .CreateHeatArea(BW_8, Material_BW_8, True, eMeshDensity.Dense, False)
 
                     Case 2
 
@@ -141,7 +141,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(19))
                         End With
                         Dim Material_BW_3 As IAECMaterial = Auswahl_Material(5).AecMaterial
-                        .CreateHeatArea(BW_3, Material_BW_3, False, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_3, Material_BW_3, False, eMeshDensity.Medium, False)
 
                         ' This area spans 9, 10, 14 and 13, covering what BW_5 and BW_6 cover in
                         ' variants 0 and 1. Points 11 and 12 are not used in this variant.
@@ -153,7 +153,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(13))
                         End With
                         Dim Material_BW_5 As IAECMaterial = Auswahl_Material(5).AecMaterial
-                        .CreateHeatArea(BW_5, Material_BW_5, False, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_5, Material_BW_5, False, eMeshDensity.Medium, False)
 
                         Dim BW_7 As Poly2 = New Poly2
                         With BW_7
@@ -162,7 +162,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(9))
                         End With
                         Dim Material_BW_7 As IAECMaterial = Auswahl_Material(5).AecMaterial
-                        .CreateHeatArea(BW_7, Material_BW_7, False, eMeshDensity.middle, False)
+                        .CreateHeatArea(BW_7, Material_BW_7, False, eMeshDensity.Medium, False)
 
                         Dim BW_8 As Poly2 = New Poly2
                         With BW_8
@@ -180,7 +180,7 @@ Partial Public Class Form_Waermebruecke_bauen
                         ' Unlike BW_8 of variants 0 and 1, this area uses selector 6 and passes
                         ' False. It also starts at point 6 rather than 15.
                         Dim Material_BW_8 As IAECMaterial = Auswahl_Material(6).AecMaterial
-                        .CreateHeatArea(BW_8, Material_BW_8, False, eMeshDensity.tenuous, False)
+                        .CreateHeatArea(BW_8, Material_BW_8, False, eMeshDensity.Dense, False)
 
                         Dim BW_9 As Poly2 = New Poly2
                         With BW_9
@@ -190,7 +190,7 @@ Partial Public Class Form_Waermebruecke_bauen
                             .AddPoint(Punkt(6))
                         End With
                         Dim Material_BW_9 As IAECMaterial = Auswahl_Material(0).AecMaterial
-                        .CreateHeatArea(BW_9, Material_BW_9, True, eMeshDensity.tenuous, False)
+                        .CreateHeatArea(BW_9, Material_BW_9, True, eMeshDensity.Dense, False)
 
                 End Select
 
@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     .AddPoint(Punkt(26))
                 End With
                 Dim Material_BW_10 As IAECMaterial = Auswahl_Material(4).AecMaterial
-                .CreateHeatArea(BW_10, Material_BW_10, False, eMeshDensity.gross, False)
+                .CreateHeatArea(BW_10, Material_BW_10, False, eMeshDensity.Low, False)
 
                 Dim BW_11 As Poly2 = New Poly2
                 With BW_11
@@ -212,7 +212,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     .AddPoint(Punkt(19))
                 End With
                 Dim Material_BW_11 As IAECMaterial = Auswahl_Material(4).AecMaterial
-                .CreateHeatArea(BW_11, Material_BW_11, False, eMeshDensity.middle, False)
+                .CreateHeatArea(BW_11, Material_BW_11, False, eMeshDensity.Medium, False)
 
                 Dim BW_12 As Poly2 = New Poly2
                 With BW_12
@@ -222,7 +222,7 @@ Partial Public Class Form_Waermebruecke_bauen
                     .AddPoint(Punkt(29))
                 End With
                 Dim Material_BW_12 As IAECMaterial = Auswahl_Material(3).AecMaterial
-                .CreateHeatArea(BW_12, Material_BW_12, False, eMeshDensity.middle, False)
+                .CreateHeatArea(BW_12, Material_BW_12, False, eMeshDensity.Medium, False)
 
 
                 Select Case Detail_1_Ausfuehrung
@@ -234,19 +234,19 @@ Partial Public Class Form_Waermebruecke_bauen
                         RB_1.AddPoint(Punkt(7))
                         RB_1.AddPoint(Punkt(9))
                         RB_1.AddPoint(Punkt(10))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Aussen, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                         Dim RB_2 As Poly2 = New Poly2
                         RB_2.AddPoint(Punkt(1))
                         RB_2.AddPoint(Punkt(24))
                         ' The two room-side boundaries meet at point 24. Each reads its own set of
                         ' fields, so their values can differ.
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                         Dim RB_3 As Poly2 = New Poly2
                         RB_3.AddPoint(Punkt(24))
                         RB_3.AddPoint(Punkt(29))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                         Dim RB_4 As Poly2 = New Poly2
                         RB_4.AddPoint(Punkt(10))
@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
                         RB_4.AddPoint(Punkt(19))
                         ' In variant 0 the ground boundary starts at point 10, where the outside
                         ' boundary ends, so the two run as one chain along the outer edge.
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.earth, RB_4, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Erdreich, RB_4, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
                         'U-Wert-Schnitte einfügen 
                         .CreateUValueSection(Punkt(30), Punkt(31), "U1", Wirkungslaenge(1), 1.0)
@@ -270,22 +270,22 @@ Partial Public Class Form_Waermebruecke_bauen
                         RB_1.AddPoint(Punkt(3))
                         RB_1.AddPoint(Punkt(6))
                         RB_1.AddPoint(Punkt(21))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Aussen, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                         Dim RB_2 As Poly2 = New Poly2
                         RB_2.AddPoint(Punkt(1))
                         RB_2.AddPoint(Punkt(24))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                         Dim RB_3 As Poly2 = New Poly2
                         RB_3.AddPoint(Punkt(24))
                         RB_3.AddPoint(Punkt(29))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.inside, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Raumtemperatur, RB_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
                         Dim RB_4 As Poly2 = New Poly2
                         RB_4.AddPoint(Punkt(22))
                         RB_4.AddPoint(Punkt(23))
-                        .CreateHeatBoundary(PsiTherm.BoundaryType.earth, RB_4, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
+                        .CreateHeatBoundary(PsiTherm.BoundaryType.Erdreich, RB_4, RB_Erdreich_1_Farbe, RB_Erdreich_1_Text, RB_Erdreich_1_Psi_Temp, RB_Erdreich_1_Psi_Rs, RB_Erdreich_1_f_Temp, RB_Erdreich_1_f_Rs)
 
                 End Select
 
@@ -293,9 +293,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' model has it.
                 Select Case Detail_1_Ausfuehrung
                     Case 0, 1
-                        .CalculationType = eCalculationType.psiValue
+                        .CalculationType = eCalculationType.Linear
                     Case 2
-                        .CalculationType = eCalculationType.fRSI
+                        .CalculationType = eCalculationType.RadialAxial
                 End Select
 
 

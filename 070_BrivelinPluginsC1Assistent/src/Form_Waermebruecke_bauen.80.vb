@@ -46,14 +46,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyEstrich.AddPoint(Punkt(6))
             PolyEstrich.AddPoint(Punkt(9))
             PolyEstrich.AddPoint(Punkt(3))
-            PsiThermDetail.CreateHeatArea(PolyEstrich, Mat_1, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            PsiThermDetail.CreateHeatArea(PolyEstrich, Mat_1, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             ' Putz
             Dim PolyPutz As New CyMath.Geo2D.Poly2()
             PolyPutz.AddPoint(Punkt(1))
             PolyPutz.AddPoint(Punkt(2))
             PolyPutz.AddPoint(Punkt(8))
             PolyPutz.AddPoint(Punkt(5))
-            PsiThermDetail.CreateHeatArea(PolyPutz, Mat_2, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(PolyPutz, Mat_2, False, PlugIns.PsiTherm.eMeshDensity.Medium, False)
             ' Areas share points by index, so neighbouring areas meet on exactly the same edge.
             Daemmung_einfuegen(PsiThermDetail, Punkt(1), Punkt(2), Punkt(5))
             ' Putz
@@ -62,7 +62,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_Putz_2.AddPoint(Punkt(8))
             Poly_Putz_2.AddPoint(Punkt(4))
             Poly_Putz_2.AddPoint(Punkt(9))
-            PsiThermDetail.CreateHeatArea(Poly_Putz_2, Mat_3, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            PsiThermDetail.CreateHeatArea(Poly_Putz_2, Mat_3, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             Daemmung_einfuegen(PsiThermDetail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(PsiThermDetail, Punkt(7), Punkt(10), Punkt(9))
             ' Fensterabdichtung
@@ -71,14 +71,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyAbdichtung.AddPoint(Punkt(21))
             PolyAbdichtung.AddPoint(Punkt(22))
             PolyAbdichtung.AddPoint(Punkt(23))
-            PsiThermDetail.CreateHeatArea(PolyAbdichtung, Mat_6, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(PolyAbdichtung, Mat_6, False, PlugIns.PsiTherm.eMeshDensity.Medium, False)
             ' Dämmung aussen
             Dim PolyDaemmung As New CyMath.Geo2D.Poly2()
             PolyDaemmung.AddPoint(Punkt(30))
             PolyDaemmung.AddPoint(Punkt(31))
             PolyDaemmung.AddPoint(Punkt(32))
             PolyDaemmung.AddPoint(Punkt(33))
-            PsiThermDetail.CreateHeatArea(PolyDaemmung, Mat_7, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            PsiThermDetail.CreateHeatArea(PolyDaemmung, Mat_7, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
             ' Estrich
             Dim PolyEstrich_2 As New CyMath.Geo2D.Poly2()
             PolyEstrich_2.AddPoint(Punkt(34))
@@ -87,7 +87,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyEstrich_2.AddPoint(Punkt(37))
             PolyEstrich_2.AddPoint(Punkt(38))
             PolyEstrich_2.AddPoint(Punkt(39))
-            PsiThermDetail.CreateHeatArea(PolyEstrich_2, Mat_8, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            PsiThermDetail.CreateHeatArea(PolyEstrich_2, Mat_8, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
             Daemmung_einfuegen(PsiThermDetail, Punkt(37), Punkt(38), Punkt(36))
             Daemmung_einfuegen(PsiThermDetail, Punkt(39), Punkt(34), Punkt(35))
             ' Dämmung unter dem Estrich
@@ -98,7 +98,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyDaemmung_2.AddPoint(Punkt(43))
             PolyDaemmung_2.AddPoint(Punkt(44))
             PolyDaemmung_2.AddPoint(Punkt(45))
-            PsiThermDetail.CreateHeatArea(PolyDaemmung_2, Mat_9, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(PolyDaemmung_2, Mat_9, False, PlugIns.PsiTherm.eMeshDensity.Medium, False)
             ' Fensterabdichtung
             Dim PolyFenster_1 As New CyMath.Geo2D.Poly2()
             PolyFenster_1.AddPoint(Punkt(60))
@@ -107,14 +107,14 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyFenster_1.AddPoint(Punkt(63))
             PolyFenster_1.AddPoint(Punkt(64))
             PolyFenster_1.AddPoint(Punkt(65))
-            PsiThermDetail.CreateHeatArea(PolyFenster_1, Mat_6, False, PlugIns.PsiTherm.eMeshDensity.middle, False)
+            PsiThermDetail.CreateHeatArea(PolyFenster_1, Mat_6, False, PlugIns.PsiTherm.eMeshDensity.Medium, False)
             ' Fensterprofil
             Dim Poly_Fenster_Profil_2 As New CyMath.Geo2D.Poly2()
             Poly_Fenster_Profil_2.AddPoint(Punkt(70))
             Poly_Fenster_Profil_2.AddPoint(Punkt(71))
             Poly_Fenster_Profil_2.AddPoint(Punkt(72))
             Poly_Fenster_Profil_2.AddPoint(Punkt(73))
-            PsiThermDetail.CreateHeatArea(Poly_Fenster_Profil_2, Mat_10, False, PlugIns.PsiTherm.eMeshDensity.tenuous, True)
+            PsiThermDetail.CreateHeatArea(Poly_Fenster_Profil_2, Mat_10, False, PlugIns.PsiTherm.eMeshDensity.Fine, True)
             ' Sturzhalter
             Dim Poly_Sturzhalter_2 As New CyMath.Geo2D.Poly2()
             Poly_Sturzhalter_2.AddPoint(Punkt(80))
@@ -125,27 +125,27 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly_Sturzhalter_2.AddPoint(Punkt(86))
             Poly_Sturzhalter_2.AddPoint(Punkt(85))
             Poly_Sturzhalter_2.AddPoint(Punkt(84))
-            PsiThermDetail.CreateHeatArea(Poly_Sturzhalter_2, Mat_7, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            PsiThermDetail.CreateHeatArea(Poly_Sturzhalter_2, Mat_7, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             Dim PolyFenster_Luft As New CyMath.Geo2D.Poly2()
             PolyFenster_Luft.AddPoint(Punkt(84))
             PolyFenster_Luft.AddPoint(Punkt(85))
             PolyFenster_Luft.AddPoint(Punkt(86))
             PolyFenster_Luft.AddPoint(Punkt(87))
-            PsiThermDetail.CreateHeatArea(PolyFenster_Luft, Mat_11, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            PsiThermDetail.CreateHeatArea(PolyFenster_Luft, Mat_11, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
             ' Beton
             Dim PolyBeton_1 As New CyMath.Geo2D.Poly2()
             PolyBeton_1.AddPoint(Punkt(100))
             PolyBeton_1.AddPoint(Punkt(101))
             PolyBeton_1.AddPoint(Punkt(102))
             PolyBeton_1.AddPoint(Punkt(103))
-            PsiThermDetail.CreateHeatArea(PolyBeton_1, Mat_5, False, PlugIns.PsiTherm.eMeshDensity.gross, False)
+            PsiThermDetail.CreateHeatArea(PolyBeton_1, Mat_5, False, PlugIns.PsiTherm.eMeshDensity.Coarse, False)
             ' Dämmung unten
             Dim PolyDaemmung_3 As New CyMath.Geo2D.Poly2()
             PolyDaemmung_3.AddPoint(Punkt(130))
             PolyDaemmung_3.AddPoint(Punkt(131))
             PolyDaemmung_3.AddPoint(Punkt(132))
             PolyDaemmung_3.AddPoint(Punkt(133))
-            PsiThermDetail.CreateHeatArea(PolyDaemmung_3, Mat_7, False, PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            PsiThermDetail.CreateHeatArea(PolyDaemmung_3, Mat_7, False, PlugIns.PsiTherm.eMeshDensity.Fine, False)
 
             'Randbedingungen
             ' außen (Vorhangsfassade)
@@ -155,26 +155,26 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRandbedingungen.AddPoint(Punkt(42))
             PolyRandbedingungen.AddPoint(Punkt(41))
 
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.outside, PolyRandbedingungen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Outer, PolyRandbedingungen, RB_Aussen_1_Farbe, RB_Aussen_1_Text, _
             RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' innen
             Dim PolyRandbedingungen_2 As New CyMath.Geo2D.Poly2()
             PolyRandbedingungen_2.AddPoint(Punkt(23))
             PolyRandbedingungen_2.AddPoint(Punkt(1))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRandbedingungen_2_1 As New CyMath.Geo2D.Poly2()
             PolyRandbedingungen_2_1.AddPoint(Punkt(1))
             PolyRandbedingungen_2_1.AddPoint(Punkt(3))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2_1, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRandbedingungen_2_3 As New CyMath.Geo2D.Poly2()
             PolyRandbedingungen_2_3.AddPoint(Punkt(103))
             PolyRandbedingungen_2_3.AddPoint(Punkt(60))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2_3, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim PolyRandbedingungen_2_2 As New CyMath.Geo2D.Poly2()
@@ -182,7 +182,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PolyRandbedingungen_2_2.AddPoint(Punkt(65))
             PolyRandbedingungen_2_2.AddPoint(Punkt(64))
             PolyRandbedingungen_2_2.AddPoint(Punkt(73))
-            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.inside, PolyRandbedingungen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
+            PsiThermDetail.CreateHeatBoundary(PlugIns.PsiTherm.BoundaryType.Inner, PolyRandbedingungen_2_2, RB_Innen_2_Farbe, RB_Innen_2_Text, _
             RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'U-Wert Abschnitte
@@ -192,11 +192,11 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Berechnungsart setzen
             Select Case Berechnungsart
                 Case 0 ' gekoppelte Berechnung bzw. U-Wert Abschnitte
-                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.UValue
                 Case 1 ' gekoppelt bzw. U-Wert Abschnitte
-                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.psiValue
+                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.UValue
                 Case 2 ' temperaturunabhängige Berechnung
-                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.fRSI
+                    PsiThermDetail.CalculationType = PlugIns.PsiTherm.eCalculationType.LSI
             End Select
 
             ' Masskette AAW

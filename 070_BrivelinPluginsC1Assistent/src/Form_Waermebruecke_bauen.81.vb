@@ -53,14 +53,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_1.AddPoint(Punkt(6))
             Flaeche_1.AddPoint(Punkt(9))
             Flaeche_1.AddPoint(Punkt(3))
-            psiDetailView.CreateHeatArea(Flaeche_1, Material_1_Luft, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_1, Material_1_Luft, False, eMeshDensity.Low)
 
             Dim Flaeche_2 As New Poly2
             Flaeche_2.AddPoint(Punkt(1))
             Flaeche_2.AddPoint(Punkt(2))
             Flaeche_2.AddPoint(Punkt(8))
             Flaeche_2.AddPoint(Punkt(5))
-            psiDetailView.CreateHeatArea(Flaeche_2, Material_2_Daemmung, False, eMeshDensity.gross)   'Dämmung
+            psiDetailView.CreateHeatArea(Flaeche_2, Material_2_Daemmung, False, eMeshDensity.Extreme_Low)   'Dämmung
             ' The hatching is drawn in addition to the heat area. It takes three corner points of
             ' the area it covers.
             Daemmung_einfuegen(psiDetailView, Punkt(1), Punkt(2), Punkt(5))
@@ -70,7 +70,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_3.AddPoint(Punkt(8))
             Flaeche_3.AddPoint(Punkt(4))
             Flaeche_3.AddPoint(Punkt(9))
-            psiDetailView.CreateHeatArea(Flaeche_3, Material_3_Stahlbeton, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_3, Material_3_Stahlbeton, False, eMeshDensity.Low)
             Daemmung_einfuegen(psiDetailView, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(psiDetailView, Punkt(7), Punkt(10), Punkt(9))
 
@@ -79,21 +79,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_4.AddPoint(Punkt(21))
             Flaeche_4.AddPoint(Punkt(22))
             Flaeche_4.AddPoint(Punkt(23))
-            psiDetailView.CreateHeatArea(Flaeche_4, Material_6_Holzbalken, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_4, Material_6_Holzbalken, False, eMeshDensity.Extreme_Low)
 
             Dim Flaeche_5 As New Poly2
             Flaeche_5.AddPoint(Punkt(30))
             Flaeche_5.AddPoint(Punkt(31))
             Flaeche_5.AddPoint(Punkt(32))
             Flaeche_5.AddPoint(Punkt(33))
-            psiDetailView.CreateHeatArea(Flaeche_5, Material_7_Gipskarton, False, eMeshDensity.middle)
+            psiDetailView.CreateHeatArea(Flaeche_5, Material_7_Gipskarton, False, eMeshDensity.Medium)
 
             Dim Flaeche_6 As New Poly2
             Flaeche_6.AddPoint(Punkt(40))
             Flaeche_6.AddPoint(Punkt(41))
             Flaeche_6.AddPoint(Punkt(42))
             Flaeche_6.AddPoint(Punkt(43))
-            psiDetailView.CreateHeatArea(Flaeche_6, Material_8_Luftraumdaemmung, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_6, Material_8_Luftraumdaemmung, False, eMeshDensity.Extreme_Low)
 
             Dim Flaeche_7 As New Poly2
             Flaeche_7.AddPoint(Punkt(50))
@@ -102,7 +102,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_7.AddPoint(Punkt(53))
             Flaeche_7.AddPoint(Punkt(54))
             Flaeche_7.AddPoint(Punkt(55))
-            psiDetailView.CreateHeatArea(Flaeche_7, Material_8_Luftraumdaemmung, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_7, Material_8_Luftraumdaemmung, False, eMeshDensity.Extreme_Low)
 
             Dim Flaeche_8 As New Poly2
             Flaeche_8.AddPoint(Punkt(60))
@@ -111,7 +111,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_8.AddPoint(Punkt(63))
             Flaeche_8.AddPoint(Punkt(64))
             Flaeche_8.AddPoint(Punkt(65))
-            psiDetailView.CreateHeatArea(Flaeche_8, Material_6_Holzbalken, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_8, Material_6_Holzbalken, False, eMeshDensity.Extreme_Low)
 
             Dim Flaeche_9 As New Poly2
             Flaeche_9.AddPoint(Punkt(70))
@@ -119,14 +119,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_9.AddPoint(Punkt(72))
             Flaeche_9.AddPoint(Punkt(73))
             ' Only this area passes the extra True argument.
-            psiDetailView.CreateHeatArea(Flaeche_9, Material_9_Wandverkleidung, False, eMeshDensity.gross, True)
+            psiDetailView.CreateHeatArea(Flaeche_9, Material_9_Wandverkleidung, False, eMeshDensity.Low, True)
 
             Dim Flaeche_10 As New Poly2
             Flaeche_10.AddPoint(Punkt(80))
             Flaeche_10.AddPoint(Punkt(81))
             Flaeche_10.AddPoint(Punkt(82))
             Flaeche_10.AddPoint(Punkt(83))
-            psiDetailView.CreateHeatArea(Flaeche_10, Material_4_Beton, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_10, Material_4_Beton, False, eMeshDensity.Low)
             Daemmung_einfuegen(psiDetailView, Punkt(80), Punkt(81), Punkt(83))
 
             Dim Flaeche_11 As New Poly2
@@ -134,7 +134,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_11.AddPoint(Punkt(85))
             Flaeche_11.AddPoint(Punkt(86))
             Flaeche_11.AddPoint(Punkt(87))
-            psiDetailView.CreateHeatArea(Flaeche_11, Material_4_Beton, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_11, Material_4_Beton, False, eMeshDensity.Low)
             Daemmung_einfuegen(psiDetailView, Punkt(84), Punkt(85), Punkt(87))
 
             ' This area shares points 88 to 95 with area 13 and points 82 to 85 with areas 10 and
@@ -153,7 +153,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_12.AddPoint(Punkt(95))
             Flaeche_12.AddPoint(Punkt(85))
             Flaeche_12.AddPoint(Punkt(84))
-            psiDetailView.CreateHeatArea(Flaeche_12, Material_4_Beton, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_12, Material_4_Beton, False, eMeshDensity.Low)
 
             ' Points 88 to 95 run in the same order as in area 12, so both areas meet along the
             ' same edge.
@@ -169,35 +169,35 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_13.AddPoint(Punkt(96))
             Flaeche_13.AddPoint(Punkt(97))
             Flaeche_13.AddPoint(Punkt(98))
-            psiDetailView.CreateHeatArea(Flaeche_13, Material_10_Mauerwerk, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_13, Material_10_Mauerwerk, False, eMeshDensity.Low)
 
             Dim Flaeche_14 As New Poly2
             Flaeche_14.AddPoint(Punkt(100))
             Flaeche_14.AddPoint(Punkt(101))
             Flaeche_14.AddPoint(Punkt(102))
             Flaeche_14.AddPoint(Punkt(103))
-            psiDetailView.CreateHeatArea(Flaeche_14, Material_5_Dachdaemmung, False, eMeshDensity.middle)
+            psiDetailView.CreateHeatArea(Flaeche_14, Material_5_Dachdaemmung, False, eMeshDensity.Medium)
 
             Dim Flaeche_15 As New Poly2
             Flaeche_15.AddPoint(Punkt(140))
             Flaeche_15.AddPoint(Punkt(141))
             Flaeche_15.AddPoint(Punkt(142))
             Flaeche_15.AddPoint(Punkt(143))
-            psiDetailView.CreateHeatArea(Flaeche_15, Material_8_Luftraumdaemmung, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_15, Material_8_Luftraumdaemmung, False, eMeshDensity.Extreme_Low)
 
             Dim Flaeche_16 As New Poly2
             Flaeche_16.AddPoint(Punkt(130))
             Flaeche_16.AddPoint(Punkt(131))
             Flaeche_16.AddPoint(Punkt(132))
             Flaeche_16.AddPoint(Punkt(133))
-            psiDetailView.CreateHeatArea(Flaeche_16, Material_7_Gipskarton, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_16, Material_7_Gipskarton, False, eMeshDensity.Low)
 
             Dim Flaeche_17 As New Poly2
             Flaeche_17.AddPoint(Punkt(120))
             Flaeche_17.AddPoint(Punkt(121))
             Flaeche_17.AddPoint(Punkt(122))
             Flaeche_17.AddPoint(Punkt(123))
-            psiDetailView.CreateHeatArea(Flaeche_17, Material_4_Beton, False, eMeshDensity.gross)
+            psiDetailView.CreateHeatArea(Flaeche_17, Material_4_Beton, False, eMeshDensity.Extreme_Low)
             Daemmung_einfuegen(psiDetailView, Punkt(120), Punkt(123), Punkt(121))
 
             ' The outside boundary runs through corners of areas 9, 13, 7 and 6. Those points must
@@ -207,31 +207,31 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_1.AddPoint(Punkt(96))
             Grenze_1.AddPoint(Punkt(52))
             Grenze_1.AddPoint(Punkt(42))
-            psiDetailView.CreateHeatBoundary(BoundaryType.outside, Grenze_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.TemperatureCurve, Grenze_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             ' The inside boundary is split into several segments. Each segment uses the same
             ' inside values as the others.
             Dim Grenze_2 As New Poly2
             Grenze_2.AddPoint(Punkt(23))
             Grenze_2.AddPoint(Punkt(1))
-            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Grenze_3 As New Poly2
             Grenze_3.AddPoint(Punkt(1))
             Grenze_3.AddPoint(Punkt(3))
-            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Grenze_4 As New Poly2
             Grenze_4.AddPoint(Punkt(103))
             Grenze_4.AddPoint(Punkt(60))
-            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Grenze_5 As New Poly2
             Grenze_5.AddPoint(Punkt(60))
             Grenze_5.AddPoint(Punkt(65))
             Grenze_5.AddPoint(Punkt(64))
             Grenze_5.AddPoint(Punkt(73))
-            psiDetailView.CreateHeatBoundary(BoundaryType.inside, Grenze_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiDetailView.CreateHeatBoundary(BoundaryType.Ti, Grenze_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' Wirkungslaenge is read from index 1 and 2 only, one for each U-value section.
             psiDetailView.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1)   'U-Wert
@@ -242,9 +242,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' it.
             Select Case Berechnungsart               'Berechnungsart
                 Case 0, 1                          'bei Psi und Tau, bei Psi
-                    psiDetailView.CalculationType = eCalculationType.psiValue
+                    psiDetailView.CalculationType = eCalculationType.PSI
                 Case 2                             'bei Tau
-                    psiDetailView.CalculationType = eCalculationType.fRSI
+                    psiDetailView.CalculationType = eCalculationType.TAU
             End Select
 
             ' Dimension chains are only added for the PSI cases. With TAU the detail has none.

@@ -237,7 +237,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' texts do not overlap.
             p1.AddPoint(Punkt(9))
             p1.AddPoint(Punkt(3))
-            Neues_Detail.CreateHeatArea(p1, Stahlbeton, False, eMeshDensity.tenuous)
+            Neues_Detail.CreateHeatArea(p1, Stahlbeton, False, eMeshDensity.High)
 
 
             'Beton
@@ -260,7 +260,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ph.AddPoint(Punkt(4))
             ph.AddPoint(Punkt(9))
 
-            Neues_Detail.CreateHeatArea(ph, Daemmung_Naehfolie, False, eMeshDensity.tenuous)
+            Neues_Detail.CreateHeatArea(ph, Daemmung_Naehfolie, False, eMeshDensity.High)
 
             Daemmung_einfuegen(Neues_Detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(Neues_Detail, Punkt(7), Punkt(10), Punkt(9))
@@ -282,7 +282,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p8.AddPoint(Punkt(32))
             p8.AddPoint(Punkt(33))
 
-            Neues_Detail.CreateHeatArea(p8, Innenputz, False, eMeshDensity.veryTenuous)
+            Neues_Detail.CreateHeatArea(p8, Innenputz, False, eMeshDensity.VeryHigh)
 
             'Fensterstock in der Mitte(-36)
             Dim p9 As New Poly2
@@ -291,7 +291,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p9.AddPoint(Punkt(36))
             p9.AddPoint(Punkt(37))
 
-            Neues_Detail.CreateHeatArea(p9, Fenster_Montageschaum, False, eMeshDensity.veryTenuous)
+            Neues_Detail.CreateHeatArea(p9, Fenster_Montageschaum, False, eMeshDensity.VeryHigh)
 
             'Dämmstreifen an der Attika über dem Fenster
             Daemmung_einfuegen(Neues_Detail, Punkt(34), Punkt(37), Punkt(35)) 'Attikadämmstreifen
@@ -325,7 +325,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p12.AddPoint(Punkt(72))
             p12.AddPoint(Punkt(73))
 
-            Neues_Detail.CreateHeatArea(p12, Aussenputz, False, eMeshDensity.tenuous, True)
+            Neues_Detail.CreateHeatArea(p12, Aussenputz, False, eMeshDensity.High, True)
 
             'Beton größer (-81)
             Dim p13 As New Poly2
@@ -334,7 +334,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p13.AddPoint(Punkt(82))
             p13.AddPoint(Punkt(83))
 
-            Neues_Detail.CreateHeatArea(p13, Daemmung_Rollprofil, False, eMeshDensity.tenuous)
+            Neues_Detail.CreateHeatArea(p13, Daemmung_Rollprofil, False, eMeshDensity.High)
             Daemmung_einfuegen(Neues_Detail, Punkt(80), Punkt(81), Punkt(83))
 
             'Mauerwerkdämmung
@@ -343,7 +343,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p13.AddPoint(Punkt(85))
             p13.AddPoint(Punkt(86))
             p13.AddPoint(Punkt(87))
-            Neues_Detail.CreateHeatArea(p13, Daemmung_Rollprofil, False, eMeshDensity.tenuous)
+            Neues_Detail.CreateHeatArea(p13, Daemmung_Rollprofil, False, eMeshDensity.High)
             Daemmung_einfuegen(Neues_Detail, Punkt(84), Punkt(85), Punkt(87))
 
             'Putz
@@ -365,7 +365,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p13.AddPoint(Punkt(84))
 
 
-            Neues_Detail.CreateHeatArea(p13, Daemmung_Rollprofil, False, eMeshDensity.tenuous)
+            Neues_Detail.CreateHeatArea(p13, Daemmung_Rollprofil, False, eMeshDensity.High)
 
             'Fenster(123)
             Dim p14 As New Poly2
@@ -380,7 +380,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p14.AddPoint(Punkt(96))
             p14.AddPoint(Punkt(97))
             p14.AddPoint(Punkt(98))
-            Neues_Detail.CreateHeatArea(p14, Fensterstock, False, eMeshDensity.tenuous)
+            Neues_Detail.CreateHeatArea(p14, Fensterstock, False, eMeshDensity.High)
 
             'Estrich 2
             Dim p3 As New Poly2()
@@ -388,7 +388,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p3.AddPoint(Punkt(101))
             p3.AddPoint(Punkt(102))
             p3.AddPoint(Punkt(103))
-            Neues_Detail.CreateHeatArea(p3, Estrich, False, eMeshDensity.veryTenuous)
+            Neues_Detail.CreateHeatArea(p3, Estrich, False, eMeshDensity.VeryHigh)
 
             'Innenputz (-131)
             Dim p5 As New Poly2
@@ -397,7 +397,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p5.AddPoint(Punkt(132))
             p5.AddPoint(Punkt(133))
 
-            Neues_Detail.CreateHeatArea(p5, Innenputz, False, eMeshDensity.tenuous)
+            Neues_Detail.CreateHeatArea(p5, Innenputz, False, eMeshDensity.High)
 
             'Aussenputz (141)
             Dim p6 As New Poly2
@@ -408,28 +408,28 @@ Partial Public Class Form_Waermebruecke_bauen
 
             ' Only this outer strip through 72, 96, 42 and 41 gets the exterior values. Every
             ' other boundary uses the interior values.
-            Neues_Detail.CreateHeatBoundary(BoundaryType.adiabat, p6, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Adiabatic, p6, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             'Wand links unten
             Dim p20 As New Poly2
             p20.AddPoint(Punkt(23))
             p20.AddPoint(Punkt(1))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p20, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Boden innen unten
             Dim p22 As New Poly2
             p22.AddPoint(Punkt(1))
             p22.AddPoint(Punkt(3))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p22, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p22, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Wand rechts oben
             Dim p24 As New Poly2
             p24.AddPoint(Punkt(103))
             p24.AddPoint(Punkt(60))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p24, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p24, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Wand links oben innen
             Dim p26 As New Poly2
@@ -438,7 +438,7 @@ Partial Public Class Form_Waermebruecke_bauen
             p26.AddPoint(Punkt(64))
             p26.AddPoint(Punkt(73))
 
-            Neues_Detail.CreateHeatBoundary(BoundaryType.inside, p26, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Neues_Detail.CreateHeatBoundary(BoundaryType.Limit_to_Temperature, p26, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U1 crosses all wall layers at half the plan length, from x 0 to the outer face. U2
             ' crosses the strip region between the x of Punkt 70 and 71, half the plan length
@@ -453,9 +453,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any value other than 0, 1 or 2 leaves CalculationType as the new view set it.
             Select Case Auswahl_Berechungsart
                 Case 0, 1 'PSI-Wert, Psi-Wert und Fpsi-Wert
-                    Neues_Detail.CalculationType = eCalculationType.psiValue
+                    Neues_Detail.CalculationType = eCalculationType.Temperature_Factor
                 Case 2 'Psi-Wert und Temperaturverlauf am Schnitt 
-                    Neues_Detail.CalculationType = eCalculationType.fRSI
+                    Neues_Detail.CalculationType = eCalculationType.Temperature_Section
             End Select
 
             ' Dimension chains are drawn only for the temperature-factor types; type 2 gets none.

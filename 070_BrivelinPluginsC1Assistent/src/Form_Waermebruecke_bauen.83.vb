@@ -245,7 +245,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(6))
         Poly_Area.AddPoint(Punkt(9))
         Poly_Area.AddPoint(Punkt(3))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Estrich, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Estrich, False, eMeshDensity.Normal, False)
 
         ' 2. Heatarea erzeugen und Dämmebene einfügen (2.Terasitten)
         Poly_Area = New Poly2
@@ -253,7 +253,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(2))
         Poly_Area.AddPoint(Punkt(8))
         Poly_Area.AddPoint(Punkt(5))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Daemmung, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Daemmung, False, eMeshDensity.Default, False)
 
         Daemmung_einfuegen(Heat_Detail, Punkt(1), Punkt(2), Punkt(5))
 
@@ -265,7 +265,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(4))
         Poly_Area.AddPoint(Punkt(9))
 
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Betonwand_innen, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Betonwand_innen, False, eMeshDensity.Normal, False)
         Daemmung_einfuegen(Heat_Detail, Punkt(8), Punkt(4), Punkt(10))
         Daemmung_einfuegen(Heat_Detail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -277,7 +277,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(42))
         Poly_Area.AddPoint(Punkt(43))
 
-        Heat_Detail.CreateHeatArea(Poly_Area, RB_Verguss, False, eMeshDensity.middle, True)
+        Heat_Detail.CreateHeatArea(Poly_Area, RB_Verguss, False, eMeshDensity.Normal, True)
 
         ' 5. Heatarea erzeugen und Dämmebene einfügen (5.Verguss)
         Poly_Area = New Poly2
@@ -285,7 +285,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(21))
         Poly_Area.AddPoint(Punkt(22))
         Poly_Area.AddPoint(Punkt(23))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Putz, True, eMeshDensity.tenuous, True)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Putz, True, eMeshDensity.Fine, True)
 
         'Heatarea im Isokörper abziehen
         Poly_Area = New Poly2
@@ -294,7 +294,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(32))
         Poly_Area.AddPoint(Punkt(33))
         Poly_Area.AddPoint(Punkt(34))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Putz, True, eMeshDensity.tenuous, True)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Putz, True, eMeshDensity.Fine, True)
 
 
         ' 8. Heatarea erzeugen (8.Terasitten)
@@ -304,7 +304,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(52))
         Poly_Area.AddPoint(Punkt(53))
 
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Mauerwerk, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Mauerwerk, False, eMeshDensity.Normal, False)
 
         ' 9. Heatarea erzeugen und Dämmebene einfügen (9.Terasitten)
         Poly_Area = New Poly2
@@ -313,7 +313,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(62))
         Poly_Area.AddPoint(Punkt(63))
 
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Betonwand_innen, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Betonwand_innen, False, eMeshDensity.Normal, False)
 
         ' 11. Heatarea erzeugen und Dämmebene einfügen (11.Verguss)
         Poly_Area = New Poly2
@@ -321,7 +321,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(101))
         Poly_Area.AddPoint(Punkt(102))
         Poly_Area.AddPoint(Punkt(103))
-        Heat_Detail.CreateHeatArea(Poly_Area, RB_Daemmung, False, eMeshDensity.tenuous, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, RB_Daemmung, False, eMeshDensity.Fine, False)
 
 
         ' 12. Heatarea erzeugen und Dämmebene einfügen (12.Verguss)
@@ -330,7 +330,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(111))
         Poly_Area.AddPoint(Punkt(112))
         Poly_Area.AddPoint(Punkt(113))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Verguss, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Verguss, False, eMeshDensity.Default, False)
 
         Daemmung_einfuegen(Heat_Detail, Punkt(110), Punkt(113), Punkt(111))
 
@@ -341,7 +341,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(122))
         Poly_Area.AddPoint(Punkt(123))
 
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Mauerwerk, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Mauerwerk, False, eMeshDensity.Normal, False)
 
         ' 15. Heatarea erzeugen (15.Stahlbeton)
         Poly_Area = New Poly2
@@ -349,7 +349,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(131))
         Poly_Area.AddPoint(Punkt(132))
         Poly_Area.AddPoint(Punkt(133))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Fenster, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Fenster, False, eMeshDensity.Default, False)
 
 
         ' 18. Heatarea erzeugen (18.Loch)
@@ -358,7 +358,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(161))
         Poly_Area.AddPoint(Punkt(162))
         Poly_Area.AddPoint(Punkt(163))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Betonwand_aussen, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Betonwand_aussen, False, eMeshDensity.Default, False)
 
         'Loch vollständig eingefügt
         Poly_Area = New Poly2
@@ -366,7 +366,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(171))
         Poly_Area.AddPoint(Punkt(172))
         Poly_Area.AddPoint(Punkt(173))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Mauerwerk, False, eMeshDensity.tenuous, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Mauerwerk, False, eMeshDensity.Fine, False)
 
         'Loch ergänzen
         Poly_Area = New Poly2
@@ -374,7 +374,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(181))
         Poly_Area.AddPoint(Punkt(182))
         Poly_Area.AddPoint(Punkt(183))
-        Heat_Detail.CreateHeatArea(Poly_Area, Material_Fenster, False, eMeshDensity.middle, False)
+        Heat_Detail.CreateHeatArea(Poly_Area, Material_Fenster, False, eMeshDensity.Default, False)
 
 
         ' 21. Wärmeisolierte Außenschale
@@ -386,7 +386,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Poly_Area.AddPoint(Punkt(34))
         ' The outer boundary runs along the open outer edge from Punkt(182) up to Punkt(34). The
         ' order of the points sets the path.
-        Heat_Detail.CreateHeatBoundary(BoundaryType.outside, Poly_Area, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_A, Poly_Area, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
         'Isowände (gegen "I") als Innen-Randbedingung
         Poly_Area = New Poly2
@@ -394,22 +394,22 @@ Partial Public Class Form_Waermebruecke_bauen
         ' top edge, the left edge, the slab underside and the lower wall end.
         Poly_Area.AddPoint(Punkt(22))
         Poly_Area.AddPoint(Punkt(1))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Poly_Area = New Poly2
         Poly_Area.AddPoint(Punkt(1))
         Poly_Area.AddPoint(Punkt(3))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Poly_Area = New Poly2
         Poly_Area.AddPoint(Punkt(103))
         Poly_Area.AddPoint(Punkt(160))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Poly_Area = New Poly2
         Poly_Area.AddPoint(Punkt(160))
         Poly_Area.AddPoint(Punkt(163))
-        Heat_Detail.CreateHeatBoundary(BoundaryType.inside, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+        Heat_Detail.CreateHeatBoundary(BoundaryType.Abg_I, Poly_Area, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
         Dim ups0_1 As Vector2
@@ -432,9 +432,9 @@ Partial Public Class Form_Waermebruecke_bauen
         ' other value leaves CalculationType as created.
         Select Case Berechnungsart
             Case 0, 1
-                Heat_Detail.CalculationType = eCalculationType.psiValue
+                Heat_Detail.CalculationType = eCalculationType.Calculation_Linear
             Case 2
-                Heat_Detail.CalculationType = eCalculationType.fRSI
+                Heat_Detail.CalculationType = eCalculationType.Calculation_3D_RadialSymmetric
         End Select
 
         '16. Textfeld und Fahnen einfügen

@@ -176,87 +176,87 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Points are added in order around the outline, so swapping two of them gives a
             ' crossed polygon.
             A1.AddPoint(Punkt(5)) : A1.AddPoint(Punkt(6)) : A1.AddPoint(Punkt(9)) : A1.AddPoint(Punkt(3))
-            Detail.CreateHeatArea(A1, Material_Luft, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(A1, Material_Luft, False, eMeshDensity.fein, False)
             Dim A2 As New Poly2
             A2.AddPoint(Punkt(1)) : A2.AddPoint(Punkt(2)) : A2.AddPoint(Punkt(8)) : A2.AddPoint(Punkt(5))
-            Detail.CreateHeatArea(A2, Material_Daemmung, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(A2, Material_Daemmung, False, eMeshDensity.normal, False)
             Daemmung_einfuegen(Detail, Punkt(1), Punkt(2), Punkt(5))
 
             Dim A4 As New Poly2
             A4.AddPoint(Punkt(6)) : A4.AddPoint(Punkt(8)) : A4.AddPoint(Punkt(4)) : A4.AddPoint(Punkt(9))
-            Detail.CreateHeatArea(A4, Material_Estrich, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(A4, Material_Estrich, False, eMeshDensity.fein, False)
             Daemmung_einfuegen(Detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(Detail, Punkt(7), Punkt(10), Punkt(9))
 
             Dim A5 As New Poly2
             A5.AddPoint(Punkt(40)) : A5.AddPoint(Punkt(41)) : A5.AddPoint(Punkt(42)) : A5.AddPoint(Punkt(43))
-            Detail.CreateHeatArea(A5, Material_Putz, False, eMeshDensity.tenuous, True)
+            Detail.CreateHeatArea(A5, Material_Putz, False, eMeshDensity.fein, True)
 
             Dim A8 As New Poly2
             A8.AddPoint(Punkt(20)) : A8.AddPoint(Punkt(21)) : A8.AddPoint(Punkt(22)) : A8.AddPoint(Punkt(23))
-            Detail.CreateHeatArea(A8, Material_Erde, True, eMeshDensity.veryTenuous, True)
+            Detail.CreateHeatArea(A8, Material_Erde, True, eMeshDensity.sehr_fein, True)
 
             Dim A9 As New Poly2
             A9.AddPoint(Punkt(30)) : A9.AddPoint(Punkt(31)) : A9.AddPoint(Punkt(32)) : A9.AddPoint(Punkt(33)) : A9.AddPoint(Punkt(34))
-            Detail.CreateHeatArea(A9, Material_Erde, True, eMeshDensity.veryTenuous, True)
+            Detail.CreateHeatArea(A9, Material_Erde, True, eMeshDensity.sehr_fein, True)
 
 
             Dim A11 As New Poly2
             A11.AddPoint(Punkt(50)) : A11.AddPoint(Punkt(51)) : A11.AddPoint(Punkt(52)) : A11.AddPoint(Punkt(53)) : A11.AddPoint(Punkt(54)) : A11.AddPoint(Punkt(55))
-            Detail.CreateHeatArea(A11, Material_Mauerwerk_Luft, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(A11, Material_Mauerwerk_Luft, False, eMeshDensity.fein, False)
             Daemmung_einfuegen(Detail, Punkt(55), Punkt(50), Punkt(51))
             Daemmung_einfuegen(Detail, Punkt(53), Punkt(54), Punkt(52))
 
             Dim A12 As New Poly2
             A12.AddPoint(Punkt(60)) : A12.AddPoint(Punkt(61)) : A12.AddPoint(Punkt(62)) : A12.AddPoint(Punkt(63))
-            Detail.CreateHeatArea(A12, Material_Estrich, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(A12, Material_Estrich, False, eMeshDensity.fein, False)
 
             Dim A14 As New Poly2
             A14.AddPoint(Punkt(100)) : A14.AddPoint(Punkt(101)) : A14.AddPoint(Punkt(102)) : A14.AddPoint(Punkt(103))
-            Detail.CreateHeatArea(A14, Material_Fenster, False, eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(A14, Material_Fenster, False, eMeshDensity.sehr_fein, False)
 
             Dim A17 As New Poly2
             A17.AddPoint(Punkt(120)) : A17.AddPoint(Punkt(121)) : A17.AddPoint(Punkt(122)) : A17.AddPoint(Punkt(123))
-            Detail.CreateHeatArea(A17, Material_Mauerwerk_WDVS, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(A17, Material_Mauerwerk_WDVS, False, eMeshDensity.fein, False)
 
             Dim A18 As New Poly2
             A18.AddPoint(Punkt(130)) : A18.AddPoint(Punkt(131)) : A18.AddPoint(Punkt(132)) : A18.AddPoint(Punkt(133))
-            Detail.CreateHeatArea(A18, Material_Mauerwerk_Putz, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(A18, Material_Mauerwerk_Putz, False, eMeshDensity.normal, False)
 
             Dim A20 As New Poly2
             A20.AddPoint(Punkt(160)) : A20.AddPoint(Punkt(161)) : A20.AddPoint(Punkt(162)) : A20.AddPoint(Punkt(163))
-            Detail.CreateHeatArea(A20, Material_Beton, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(A20, Material_Beton, False, eMeshDensity.normal, False)
 
             Dim A22 As New Poly2
             A22.AddPoint(Punkt(170)) : A22.AddPoint(Punkt(171)) : A22.AddPoint(Punkt(172)) : A22.AddPoint(Punkt(173))
-            Detail.CreateHeatArea(A22, Material_Mauerwerk_WDVS, False, eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(A22, Material_Mauerwerk_WDVS, False, eMeshDensity.sehr_fein, False)
 
             Dim A24 As New Poly2
             A24.AddPoint(Punkt(180)) : A24.AddPoint(Punkt(181)) : A24.AddPoint(Punkt(182)) : A24.AddPoint(Punkt(183))
-            Detail.CreateHeatArea(A24, Material_Mauerwerk_Putz, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(A24, Material_Mauerwerk_Putz, False, eMeshDensity.normal, False)
 
             Dim RB_1 As New Poly2
             RB_1.AddPoint(Punkt(182)) : RB_1.AddPoint(Punkt(32)) : RB_1.AddPoint(Punkt(31)) : RB_1.AddPoint(Punkt(30)) : RB_1.AddPoint(Punkt(34))
             ' RB_1 is an open polyline along the outer edge, using the outer boundary settings.
             ' RB_2 to RB_5 all share the inner settings.
-            Detail.CreateHeatBoundary(BoundaryType.outside, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Drucklose_Schicht, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim RB_2 As New Poly2
             RB_2.AddPoint(Punkt(22)) : RB_2.AddPoint(Punkt(1))
-            Detail.CreateHeatBoundary(BoundaryType.inside, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim RB_3 As New Poly2
             RB_3.AddPoint(Punkt(1)) : RB_3.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.inside, RB_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_4 As New Poly2
             RB_4.AddPoint(Punkt(103)) : RB_4.AddPoint(Punkt(160))
-            Detail.CreateHeatBoundary(BoundaryType.inside, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim RB_5 As New Poly2
             RB_5.AddPoint(Punkt(160)) : RB_5.AddPoint(Punkt(163))
-            Detail.CreateHeatBoundary(BoundaryType.inside, RB_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion, RB_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim U_1_von As Vector2 = Punkt(200), U_1_bis As Vector2 = Punkt(201)
             Detail.CreateUValueSection(U_1_von, U_1_bis, "U1", Wirkungslaenge(1), 1)
@@ -267,9 +267,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other value leaves CalculationType as the view was created.
             Select Case Berechnungsart
                 Case 0, 1   'L2D
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.Linear2D
                 Case 2
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.Radial2D
             End Select
 
             ' And evaluates both comparisons, which is harmless here.

@@ -232,14 +232,14 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Platte.AddPoint(Punkt(6))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Platte.AddPoint(Punkt(9))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Platte.AddPoint(Punkt(3))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Platte, Beton, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(poly_Platte, Beton, False, eMeshDensity.fein, False)
             '---DÄMMUNG-------------------------------------
             Dim poly_Daemmung As Geo2D.Poly2 = New Geo2D.Poly2
             poly_Daemmung.AddPoint(Punkt(1))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Daemmung.AddPoint(Punkt(2))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Daemmung.AddPoint(Punkt(8))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Daemmung.AddPoint(Punkt(5))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Daemmung, Daemmung, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(poly_Daemmung, Daemmung, False, eMeshDensity.normal, False)
             ' Daemmung_einfuegen is called with three or four points. The points chosen give the
             ' rectangle drawn with insulation hatching.
             Daemmung_einfuegen(Detail, Punkt(1), Punkt(2), Punkt(5))
@@ -249,7 +249,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Forst.AddPoint(Punkt(8))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst.AddPoint(Punkt(4))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst.AddPoint(Punkt(9))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Forst, Forst, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(poly_Forst, Forst, False, eMeshDensity.fein, False)
             Daemmung_einfuegen(Detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(Detail, Punkt(7), Punkt(10), Punkt(9))
             '_____________________________________________________________________________
@@ -260,14 +260,14 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_platte_werner.AddPoint(Punkt(42))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_platte_werner.AddPoint(Punkt(43))     'Punkte im Uhrzeigersinn aufzeichnen
             ' Only this area and the two Estrich areas pass True as the last argument.
-            Detail.CreateHeatArea(poly_platte_werner, Tauwerk, False, eMeshDensity.tenuous, True)
+            Detail.CreateHeatArea(poly_platte_werner, Tauwerk, False, eMeshDensity.fein, True)
             '---FORST platte_________________________________________________
             Dim poly_Forst_Platte As Geo2D.Poly2 = New Geo2D.Poly2
             poly_Forst_Platte.AddPoint(Punkt(40))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_Platte.AddPoint(Punkt(41))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_Platte.AddPoint(Punkt(45))     'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_Platte.AddPoint(Punkt(44))     'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Forst_Platte, Forst, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(poly_Forst_Platte, Forst, False, eMeshDensity.fein, False)
             Daemmung_einfuegen(Detail, Punkt(40), Punkt(41), Punkt(44), Punkt(45))
             '_____________________________________________________________________________
             '---beton_______________________________________________
@@ -276,7 +276,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_beton.AddPoint(Punkt(21))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_beton.AddPoint(Punkt(22))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_beton.AddPoint(Punkt(23))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_beton, Estrich, True, eMeshDensity.veryTenuous, True)
+            Detail.CreateHeatArea(poly_beton, Estrich, True, eMeshDensity.sehr_fein, True)
             '---luftschlitz_______________________________________________
             Dim poly_luftschlitz As Geo2D.Poly2 = New Geo2D.Poly2
             poly_luftschlitz.AddPoint(Punkt(30))         'Punkte im Uhrzeigersinn aufzeichnen
@@ -284,7 +284,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_luftschlitz.AddPoint(Punkt(32))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz.AddPoint(Punkt(33))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz.AddPoint(Punkt(34))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_luftschlitz, Estrich, True, eMeshDensity.veryTenuous, True)
+            Detail.CreateHeatArea(poly_luftschlitz, Estrich, True, eMeshDensity.sehr_fein, True)
             '_____________________________________________________________________________
             '---dämmset fins______________________________________________________________________
             Dim poly_hartbitumen As Geo2D.Poly2 = New Geo2D.Poly2
@@ -294,7 +294,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_hartbitumen.AddPoint(Punkt(53))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_hartbitumen.AddPoint(Punkt(54))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_hartbitumen.AddPoint(Punkt(55))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_hartbitumen, Luftschicht, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(poly_hartbitumen, Luftschicht, False, eMeshDensity.fein, False)
             Daemmung_einfuegen(Detail, Punkt(55), Punkt(50), Punkt(51))
             Daemmung_einfuegen(Detail, Punkt(53), Punkt(54), Punkt(52))
             '---dämmset_luft______________________________________________________________________
@@ -303,7 +303,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_luftschlitz_daemmung.AddPoint(Punkt(61))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_daemmung.AddPoint(Punkt(62))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_daemmung.AddPoint(Punkt(63))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_luftschlitz_daemmung, Forst, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(poly_luftschlitz_daemmung, Forst, False, eMeshDensity.fein, False)
             Daemmung_einfuegen(Detail, Punkt(60), Punkt(61), Punkt(63), Punkt(62))
             '---STAHLBETON________________________________________________________
             Dim poly_stahlbeton As Geo2D.Poly2 = New Geo2D.Poly2
@@ -311,7 +311,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_stahlbeton.AddPoint(Punkt(101))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_stahlbeton.AddPoint(Punkt(102))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_stahlbeton.AddPoint(Punkt(103))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_stahlbeton, Mauerwerk_alt, False, eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(poly_stahlbeton, Mauerwerk_alt, False, eMeshDensity.sehr_fein, False)
 
             '---DÄMMUNG_PLATTE_______________________________________________
             Dim poly_daemmung_platte As Geo2D.Poly2 = New Geo2D.Poly2
@@ -319,7 +319,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_daemmung_platte.AddPoint(Punkt(121))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_daemmung_platte.AddPoint(Punkt(122))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_daemmung_platte.AddPoint(Punkt(123))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_daemmung_platte, Beton_unsichtbar, False, eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(poly_daemmung_platte, Beton_unsichtbar, False, eMeshDensity.fein, False)
 
             '---LUFTSCHICHT_VENTILIERT________________________________________
             Dim poly_luftschlitz_nonpaced As Geo2D.Poly2 = New Geo2D.Poly2
@@ -327,7 +327,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_luftschlitz_nonpaced.AddPoint(Punkt(131))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_nonpaced.AddPoint(Punkt(132))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_luftschlitz_nonpaced.AddPoint(Punkt(133))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_luftschlitz_nonpaced, Daemmung_Luftschlitz, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(poly_luftschlitz_nonpaced, Daemmung_Luftschlitz, False, eMeshDensity.normal, False)
 
             '---MAUERWERK_____________________________________________________
             Dim poly_Mauerwerk As Geo2D.Poly2 = New Geo2D.Poly2
@@ -335,7 +335,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Mauerwerk.AddPoint(Punkt(161))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Mauerwerk.AddPoint(Punkt(162))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Mauerwerk.AddPoint(Punkt(163))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Mauerwerk, Tauwerk_Keil, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(poly_Mauerwerk, Tauwerk_Keil, False, eMeshDensity.normal, False)
 
             '---TAUWERK________________________________________________________
             Dim poly_Tauwerk As Geo2D.Poly2 = New Geo2D.Poly2
@@ -343,7 +343,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Tauwerk.AddPoint(Punkt(171))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Tauwerk.AddPoint(Punkt(172))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Tauwerk.AddPoint(Punkt(173))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Tauwerk, Platte, False, eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(poly_Tauwerk, Platte, False, eMeshDensity.sehr_fein, False)
 
             '---FORST______________________________________________________________
             Dim poly_Forst_rest As Geo2D.Poly2 = New Geo2D.Poly2
@@ -351,7 +351,7 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_Forst_rest.AddPoint(Punkt(181))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_rest.AddPoint(Punkt(182))         'Punkte im Uhrzeigersinn aufzeichnen
             poly_Forst_rest.AddPoint(Punkt(183))         'Punkte im Uhrzeigersinn aufzeichnen
-            Detail.CreateHeatArea(poly_Forst_rest, Daemmung_Luftschlitz, False, eMeshDensity.middle, False)
+            Detail.CreateHeatArea(poly_Forst_rest, Daemmung_Luftschlitz, False, eMeshDensity.normal, False)
 
             '---RANDBEDINGUNGEN__________________________________________________________
 
@@ -363,28 +363,28 @@ Partial Public Class Form_Waermebruecke_bauen
             poly_RB_Aussen_1.AddPoint(Punkt(31))
             poly_RB_Aussen_1.AddPoint(Punkt(30))
             poly_RB_Aussen_1.AddPoint(Punkt(34))
-            Detail.CreateHeatBoundary(BoundaryType.outside, poly_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion_aussen_LW, poly_RB_Aussen_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim poly_RB_Innen_1 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_1.AddPoint(Punkt(22))
             poly_RB_Innen_1.AddPoint(Punkt(1))
             ' All four inner boundaries use the RB_Innen_2 values. Changing those fields changes
             ' every inner side at once.
-            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_1, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim poly_RB_Innen_2 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_2.AddPoint(Punkt(1))
             poly_RB_Innen_2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             Dim poly_RB_Innen_3 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_3.AddPoint(Punkt(103))
             poly_RB_Innen_3.AddPoint(Punkt(160))
-            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim poly_RB_Innen_4 As CyMath.Geo2D.Poly2 = New CyMath.Geo2D.Poly2
             poly_RB_Innen_4.AddPoint(Punkt(160))
             poly_RB_Innen_4.AddPoint(Punkt(163))
-            Detail.CreateHeatBoundary(BoundaryType.inside, poly_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(BoundaryType.Konvektion_Raum, poly_RB_Innen_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
             '_U-WERT_______________________________________________________________________________________________________
 
             Detail.CreateUValueSection(Punkt(200), Punkt(201), "U1", Wirkungslaenge(1), 1.0)
@@ -393,9 +393,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' has.
             Select Case Berechnungsart
                 Case 0, 1 'KANTG, EnEV, Baubestand
-                    Detail.CalculationType = eCalculationType.psiValue
+                    Detail.CalculationType = eCalculationType.EnEV_KanteOG
                 Case 2    'Mittelwand
-                    Detail.CalculationType = eCalculationType.fRSI
+                    Detail.CalculationType = eCalculationType.EnEV_MittelwandOG
             End Select
             '_BESCHRIFTUNG_____________________________________________________________________________________________________
             If Berechnungsart = 0 Or Berechnungsart = 1 Then 'KANTG, Baubestand

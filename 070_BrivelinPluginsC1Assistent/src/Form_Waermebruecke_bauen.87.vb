@@ -159,7 +159,7 @@ Partial Public Class Form_Waermebruecke_bauen
             KonstruktionsFlaeche_1.AddPoint(Punkt(6))
             KonstruktionsFlaeche_1.AddPoint(Punkt(9))
             KonstruktionsFlaeche_1.AddPoint(Punkt(3))
-            DetailView.CreateHeatArea(KonstruktionsFlaeche_1, Putz, False, eMeshDensity.tenuous)
+            DetailView.CreateHeatArea(KonstruktionsFlaeche_1, Putz, False, eMeshDensity.eMD_High)
 
             Dim KonstruktionsFlaeche_2 As New Geo2D.Poly2
             KonstruktionsFlaeche_2.AddPoint(Punkt(1))
@@ -176,7 +176,7 @@ Partial Public Class Form_Waermebruecke_bauen
             KonstruktionsFlaeche_5.AddPoint(Punkt(8))
             KonstruktionsFlaeche_5.AddPoint(Punkt(4))
             KonstruktionsFlaeche_5.AddPoint(Punkt(9))
-            DetailView.CreateHeatArea(KonstruktionsFlaeche_5, Daemmung, False, eMeshDensity.tenuous)
+            DetailView.CreateHeatArea(KonstruktionsFlaeche_5, Daemmung, False, eMeshDensity.eMD_High)
 
             'Schlaufendaemmung einfügen
             Daemmung_einfuegen(DetailView, Punkt(8), Punkt(4), Punkt(10))
@@ -188,7 +188,7 @@ Partial Public Class Form_Waermebruecke_bauen
             KonstruktionsFlaeche_1b.AddPoint(Punkt(106))
             KonstruktionsFlaeche_1b.AddPoint(Punkt(109))
             KonstruktionsFlaeche_1b.AddPoint(Punkt(103))
-            DetailView.CreateHeatArea(KonstruktionsFlaeche_1b, Putz, False, eMeshDensity.tenuous)
+            DetailView.CreateHeatArea(KonstruktionsFlaeche_1b, Putz, False, eMeshDensity.eMD_High)
 
             Dim KonstruktionsFlaeche_2b As New Geo2D.Poly2
             KonstruktionsFlaeche_2b.AddPoint(Punkt(101))
@@ -204,7 +204,7 @@ Partial Public Class Form_Waermebruecke_bauen
             KonstruktionsFlaeche_5b.AddPoint(Punkt(108))
             KonstruktionsFlaeche_5b.AddPoint(Punkt(104))
             KonstruktionsFlaeche_5b.AddPoint(Punkt(109))
-            DetailView.CreateHeatArea(KonstruktionsFlaeche_5b, Daemmung, False, eMeshDensity.tenuous)
+            DetailView.CreateHeatArea(KonstruktionsFlaeche_5b, Daemmung, False, eMeshDensity.eMD_High)
 
             'Schlaufendaemmung einfügen
             Daemmung_einfuegen(DetailView, Punkt(108), Punkt(104), Punkt(110))
@@ -218,7 +218,7 @@ Partial Public Class Form_Waermebruecke_bauen
             KonstruktionsFlaeche_6.AddPoint(Punkt(18))
             ' This band runs under the whole model from Punkt(14) to Punkt(18) and gets the
             ' ultra-high mesh, like the wall core.
-            DetailView.CreateHeatArea(KonstruktionsFlaeche_6, Holz, False, eMeshDensity.veryTenuous)
+            DetailView.CreateHeatArea(KonstruktionsFlaeche_6, Holz, False, eMeshDensity.eMD_UltraHigh)
 
             Dim KonstruktionsFlaeche_7 As New Geo2D.Poly2
             KonstruktionsFlaeche_7.AddPoint(Punkt(20))
@@ -239,7 +239,7 @@ Partial Public Class Form_Waermebruecke_bauen
             KonstruktionsFlaeche_9.AddPoint(Punkt(31))
             KonstruktionsFlaeche_9.AddPoint(Punkt(32))
             KonstruktionsFlaeche_9.AddPoint(Punkt(33))
-            DetailView.CreateHeatArea(KonstruktionsFlaeche_9, Mauerwerk_YTONG_WM, False, eMeshDensity.veryTenuous)
+            DetailView.CreateHeatArea(KonstruktionsFlaeche_9, Mauerwerk_YTONG_WM, False, eMeshDensity.eMD_UltraHigh)
 
             'Randbedingungen einziehen
             'Bereich Erdreich 
@@ -248,30 +248,30 @@ Partial Public Class Form_Waermebruecke_bauen
             Rand_1.AddPoint(Punkt(18))
             ' Ground acts only on the bottom edge of the Holz band, the same edge the dimension
             ' chain measures.
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.earth, Rand_1, RB_Erdreich_3_Farbe, RB_Erdreich_3_Text, RB_Erdreich_3_Psi_Temp, RB_Erdreich_3_Psi_Rs, RB_Erdreich_3_f_Temp, RB_Erdreich_3_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Ground, Rand_1, RB_Erdreich_3_Farbe, RB_Erdreich_3_Text, RB_Erdreich_3_Psi_Temp, RB_Erdreich_3_Psi_Rs, RB_Erdreich_3_f_Temp, RB_Erdreich_3_f_Rs)
 
             'Bereich Innen
             Dim Rand_2 As New Geo2D.Poly2
             Rand_2.AddPoint(Punkt(103))
             Rand_2.AddPoint(Punkt(101))
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Rand_3 As New Geo2D.Poly2
             Rand_3.AddPoint(Punkt(1))
             Rand_3.AddPoint(Punkt(3))
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Rand_4 As New Geo2D.Poly2
             Rand_4.AddPoint(Punkt(101))
             Rand_4.AddPoint(Punkt(62))
             ' Rand_4 and Rand_5 run up the two outer faces of the wall from floor level to height
             ' Laenge and use the RB_Innen_2 set, while the two floor tops use RB_Innen_3.
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Rand_5 As New Geo2D.Poly2
             Rand_5.AddPoint(Punkt(1))
             Rand_5.AddPoint(Punkt(23))
-            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Rand_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            DetailView.CreateHeatBoundary(PsiTherm.BoundaryType.BDT_Indoor, Rand_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Einfügen des U-Wert-Schnitts mit zugehöriger Wirkungslänge
             Dim Punkt_U1_unten As Vector2
@@ -286,16 +286,16 @@ Partial Public Class Form_Waermebruecke_bauen
             ' created.
             Select Case Auswahl_Berechnungsart
                 Case 0, 1
-                    DetailView.CalculationType = eCalculationType.psiValue 'Dämmung ganz innen drin!
+                    DetailView.CalculationType = eCalculationType.eCT_AXI 'Dämmung ganz innen drin!
 
                 Case 2
-                    DetailView.CalculationType = eCalculationType.fRSI
+                    DetailView.CalculationType = eCalculationType.eCT_2D
 
             End Select
 
             ' Climate data is always set with these fixed values, whatever calculation type was
             ' chosen.
-            DetailView.SetClimateData(PsiTherm.eTypeOfClimateData.freeDefination, 7.5, 20.0)
+            DetailView.SetClimateData(PsiTherm.eTypeOfClimateData.eTOCD_RiEi, 7.5, 20.0)
 
             'Masskette einfügen
             If Auswahl_Berechnungsart >= 0 AndAlso Auswahl_Berechnungsart <= 1 Then

@@ -63,7 +63,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea1.AddPoint(Punkt(4))
             ' Each area is a quadrilateral built from four indices of one Punkt block. Changing a
             ' block in the dimensions routine changes the polygon here.
-            CurrentPsiThermView.CreateHeatArea(MaterialArea1, Material1, False, eMeshDensity.middle, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea1, Material1, False, eMeshDensity.Standard, False)
 
             'Material_2(10,11,12,13)
             Dim MaterialArea2 As New CyMath.Geo2D.Poly2
@@ -71,7 +71,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea2.AddPoint(Punkt(11))
             MaterialArea2.AddPoint(Punkt(12))
             MaterialArea2.AddPoint(Punkt(13))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea2, Material2, False, eMeshDensity.tenuous, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea2, Material2, False, eMeshDensity.Dense, False)
 
             'Material_3(20 - 23) 
 
@@ -80,7 +80,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea3.AddPoint(Punkt(21))
             MaterialArea3.AddPoint(Punkt(22))
             MaterialArea3.AddPoint(Punkt(23))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea3, Material3, False, eMeshDensity.middle, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea3, Material3, False, eMeshDensity.Standard, False)
 
             'Material_4(30 - 33, 35 - 38)
             Dim MaterialArea4_1 As New CyMath.Geo2D.Poly2
@@ -88,14 +88,14 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea4_1.AddPoint(Punkt(31))
             MaterialArea4_1.AddPoint(Punkt(32))
             MaterialArea4_1.AddPoint(Punkt(33))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea4_1, Material4, False, eMeshDensity.middle, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea4_1, Material4, False, eMeshDensity.Standard, False)
 
             Dim MaterialArea4_2 As New CyMath.Geo2D.Poly2
             MaterialArea4_2.AddPoint(Punkt(35))
             MaterialArea4_2.AddPoint(Punkt(36))
             MaterialArea4_2.AddPoint(Punkt(37))
             MaterialArea4_2.AddPoint(Punkt(38))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea4_2, Material4, False, eMeshDensity.middle, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea4_2, Material4, False, eMeshDensity.Standard, False)
 
             'Material_5(40 - 43, 45 - 48)
             Dim MaterialArea5_1 As New CyMath.Geo2D.Poly2
@@ -103,14 +103,14 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea5_1.AddPoint(Punkt(41))
             MaterialArea5_1.AddPoint(Punkt(42))
             MaterialArea5_1.AddPoint(Punkt(43))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea5_1, Material5, False, eMeshDensity.middle, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea5_1, Material5, False, eMeshDensity.Standard, False)
 
             Dim MaterialArea5_2 As New CyMath.Geo2D.Poly2
             MaterialArea5_2.AddPoint(Punkt(45))
             MaterialArea5_2.AddPoint(Punkt(46))
             MaterialArea5_2.AddPoint(Punkt(47))
             MaterialArea5_2.AddPoint(Punkt(48))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea5_2, Material5, False, eMeshDensity.middle, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea5_2, Material5, False, eMeshDensity.Standard, False)
 
             'Material_6
             'Material_6_a(50 - 53)
@@ -119,7 +119,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea6_a_1.AddPoint(Punkt(51))
             MaterialArea6_a_1.AddPoint(Punkt(52))
             MaterialArea6_a_1.AddPoint(Punkt(53))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea6_a_1, Material6, False, eMeshDensity.tenuous, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea6_a_1, Material6, False, eMeshDensity.Dense, False)
             ' Daemmung_einfuegen receives three corners of the area just created: the first, the
             ' second and the fourth.
             Daemmung_einfuegen(CurrentPsiThermView, Punkt(50), Punkt(51), Punkt(53))
@@ -130,7 +130,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea6_a_2.AddPoint(Punkt(61))
             MaterialArea6_a_2.AddPoint(Punkt(62))
             MaterialArea6_a_2.AddPoint(Punkt(63))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea6_a_2, Material6, False, eMeshDensity.tenuous, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea6_a_2, Material6, False, eMeshDensity.Dense, False)
             Daemmung_einfuegen(CurrentPsiThermView, Punkt(60), Punkt(61), Punkt(63))
 
             'Material_6_a(70 - 73)
@@ -139,7 +139,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea6_a_3.AddPoint(Punkt(71))
             MaterialArea6_a_3.AddPoint(Punkt(72))
             MaterialArea6_a_3.AddPoint(Punkt(73))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea6_a_3, Material6, False, eMeshDensity.tenuous, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea6_a_3, Material6, False, eMeshDensity.Dense, False)
             Daemmung_einfuegen(CurrentPsiThermView, Punkt(70), Punkt(71), Punkt(73))
 
             'Material_Rahmen(80 - 83)
@@ -150,7 +150,7 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea7_1.AddPoint(Punkt(83))
             ' The frame areas take their material from the hidden selector at index 2, not from
             ' the visible ones.
-            CurrentPsiThermView.CreateHeatArea(MaterialArea7_1, Material_Rahmen, False, eMeshDensity.gross, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea7_1, Material_Rahmen, False, eMeshDensity.Coarse, False)
 
             'Material_Rahmen(90 - 93)
             Dim MaterialArea7_2 As New CyMath.Geo2D.Poly2
@@ -158,14 +158,14 @@ Partial Public Class Form_Waermebruecke_bauen
             MaterialArea7_2.AddPoint(Punkt(91))
             MaterialArea7_2.AddPoint(Punkt(92))
             MaterialArea7_2.AddPoint(Punkt(93))
-            CurrentPsiThermView.CreateHeatArea(MaterialArea7_2, Material_Rahmen, False, eMeshDensity.gross, False)
+            CurrentPsiThermView.CreateHeatArea(MaterialArea7_2, Material_Rahmen, False, eMeshDensity.Coarse, False)
 
             'Rand oben
             Dim Grenze_Aussen_2 As New CyMath.Geo2D.Poly2
             Grenze_Aussen_2.AddPoint(Punkt(73))
             Grenze_Aussen_2.AddPoint(Punkt(62))
             ' Only the top edge is an Insulated boundary; every other edge here is Adiabatic.
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.adiabat, Grenze_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Insulated, Grenze_Aussen_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'Rand rechts
             Dim Grenze_Innen_1 As New CyMath.Geo2D.Poly2
@@ -173,25 +173,25 @@ Partial Public Class Form_Waermebruecke_bauen
             Grenze_Innen_1.AddPoint(Punkt(35))
             ' The right and concrete edges share the RB_Innen_1 values, and the bottom and left
             ' edges share the RB_Innen_2 values. Changing one of these fields changes both edges.
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.adiabat, Grenze_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'Rand Beton
             Dim Grenze_Innen_1b As New CyMath.Geo2D.Poly2
             Grenze_Innen_1b.AddPoint(Punkt(31))
             Grenze_Innen_1b.AddPoint(Punkt(30))
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.adiabat, Grenze_Innen_1b, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_1b, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'Rand unten
             Dim Grenze_Innen_2 As New CyMath.Geo2D.Poly2
             Grenze_Innen_2.AddPoint(Punkt(35))
             Grenze_Innen_2.AddPoint(Punkt(22))
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.adiabat, Grenze_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Rand links
             Dim Grenze_Innen_2b As New CyMath.Geo2D.Poly2
             Grenze_Innen_2b.AddPoint(Punkt(4))
             Grenze_Innen_2b.AddPoint(Punkt(30))
-            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.adiabat, Grenze_Innen_2b, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            CurrentPsiThermView.CreateHeatBoundary(BoundaryType.Adiabatic, Grenze_Innen_2b, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'Uwert_Abschnitt
             Dim AbschnittA As Vector2
@@ -202,9 +202,9 @@ Partial Public Class Form_Waermebruecke_bauen
 
             'Rechenart einstellen
             Select Case Berechnungsart
-                Case 0 : CurrentPsiThermView.CalculationType = eCalculationType.psiValue
-                Case 1 : CurrentPsiThermView.CalculationType = eCalculationType.psiValue
-                Case 2 : CurrentPsiThermView.CalculationType = eCalculationType.fRSI
+                Case 0 : CurrentPsiThermView.CalculationType = eCalculationType.TemperaturfactorAndPsiValue
+                Case 1 : CurrentPsiThermView.CalculationType = eCalculationType.TemperaturfactorAndPsiValue
+                Case 2 : CurrentPsiThermView.CalculationType = eCalculationType.TemperatureProfile
             End Select
 
             'Sonstige Beschriftung

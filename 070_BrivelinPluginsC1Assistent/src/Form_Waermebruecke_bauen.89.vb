@@ -90,7 +90,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(3))
             Abschnitt.AddPoint(Punkt(4))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Estrich, False, PsiTherm.eMeshDensity.middle, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Estrich, False, PsiTherm.eMeshDensity.Medium_0, False)
 
 
             'Bereich: Dämmung
@@ -100,7 +100,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(12))
             Abschnitt.AddPoint(Punkt(13))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung, False, PsiTherm.eMeshDensity.Fine_2, False)
 
 
             'Bereich: Stahlbeton
@@ -110,7 +110,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(22))
             Abschnitt.AddPoint(Punkt(23))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Stahlbeton, False, PsiTherm.eMeshDensity.middle, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Stahlbeton, False, PsiTherm.eMeshDensity.Medium_0, False)
 
 
             'Bereich: Putz
@@ -120,7 +120,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(32))
             Abschnitt.AddPoint(Punkt(33))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Putz, False, PsiTherm.eMeshDensity.middle, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Putz, False, PsiTherm.eMeshDensity.Medium_0, False)
 
 
             'Bereich: Putz
@@ -130,7 +130,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(37))
             Abschnitt.AddPoint(Punkt(38))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Putz, False, PsiTherm.eMeshDensity.middle, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Putz, False, PsiTherm.eMeshDensity.Medium_0, False)
 
 
             'Bereich: Mauerwerk
@@ -140,7 +140,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(42))
             Abschnitt.AddPoint(Punkt(43))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Mauerwerk, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Mauerwerk, False, PsiTherm.eMeshDensity.Fine_2, False)
 
 
             'Bereich: Dämmung hilfsweise
@@ -150,7 +150,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(52))
             Abschnitt.AddPoint(Punkt(53))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung_hilf, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung_hilf, False, PsiTherm.eMeshDensity.Fine_2, False)
 
             ' The call receives the first corner of the rectangle just filled and the two corners
             ' next to it in polygon order. The two calls below follow the same pattern.
@@ -163,7 +163,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(62))
             Abschnitt.AddPoint(Punkt(63))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung_hilf, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung_hilf, False, PsiTherm.eMeshDensity.Fine_2, False)
 
             Call Daemmung_einfuegen(psi_detail_element, Punkt(60), Punkt(61), Punkt(63))
 
@@ -175,7 +175,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(72))
             Abschnitt.AddPoint(Punkt(73))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung_hilf, False, PsiTherm.eMeshDensity.tenuous, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Daemmung_hilf, False, PsiTherm.eMeshDensity.Fine_2, False)
 
             Call Daemmung_einfuegen(psi_detail_element, Punkt(70), Punkt(71), Punkt(73))
 
@@ -188,7 +188,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(83))
 
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Luftschicht_einseitig, False, PsiTherm.eMeshDensity.middle, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Luftschicht_einseitig, False, PsiTherm.eMeshDensity.Medium_1, False)
 
             'Luftschicht
             Abschnitt = New Poly2
@@ -197,7 +197,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Abschnitt.AddPoint(Punkt(92))
             Abschnitt.AddPoint(Punkt(93))
 
-            psi_detail_element.CreateHeatArea(Abschnitt, M_Luftschicht_einseitig, False, PsiTherm.eMeshDensity.middle, False)
+            psi_detail_element.CreateHeatArea(Abschnitt, M_Luftschicht_einseitig, False, PsiTherm.eMeshDensity.Medium_1, False)
 
             'RB Außen 2
             Abschnitt = New Poly2
@@ -205,19 +205,19 @@ Partial Public Class Form_Waermebruecke_bauen
             ' 73 and 62 belong to the two outermost wall areas.
             Abschnitt.AddPoint(Punkt(73))
             Abschnitt.AddPoint(Punkt(62))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.outside, Abschnitt, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.OutsideAir, Abschnitt, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             'RB Innen 1
             Abschnitt = New Poly2
             Abschnitt.AddPoint(Punkt(36))
             Abschnitt.AddPoint(Punkt(35))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'RB Innen 1
             Abschnitt = New Poly2
             Abschnitt.AddPoint(Punkt(31))
             Abschnitt.AddPoint(Punkt(30))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             'RB Innen 2
             Abschnitt = New Poly2
@@ -225,13 +225,13 @@ Partial Public Class Form_Waermebruecke_bauen
             ' values. Edges of the same room side can therefore get different conditions.
             Abschnitt.AddPoint(Punkt(35))
             Abschnitt.AddPoint(Punkt(22))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             'RB Innen 2
             Abschnitt = New Poly2
             Abschnitt.AddPoint(Punkt(4))
             Abschnitt.AddPoint(Punkt(30))
-            psi_detail_element.CreateHeatBoundary(BoundaryType.inside, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psi_detail_element.CreateHeatBoundary(BoundaryType.InsideAir, Abschnitt, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             'EfU-Wert
@@ -247,7 +247,7 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Any other item data leaves CalculationType as the new view set it.
             Select Case eType
                 Case 0, 1
-                    psi_detail_element.CalculationType = eCalculationType.psiValue
+                    psi_detail_element.CalculationType = eCalculationType.Psi
                 Case 2
                     psi_detail_element.CalculationType = eCalculationType.fRsi
                 Case Else

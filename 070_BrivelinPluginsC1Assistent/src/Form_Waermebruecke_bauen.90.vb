@@ -62,14 +62,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_1.AddPoint(Punkt(6))
             Polygon_1.AddPoint(Punkt(9))
             Polygon_1.AddPoint(Punkt(3))
-            PsiTherm_View.CreateHeatArea(Polygon_1, Material_1, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_1, Material_1, False, PsiTherm.eMeshDensity.FineMesh, False)
 
             Dim Polygon_2 As New CyMath.Geo2D.Poly2
             Polygon_2.AddPoint(Punkt(1))
             Polygon_2.AddPoint(Punkt(2))
             Polygon_2.AddPoint(Punkt(8))
             Polygon_2.AddPoint(Punkt(5))
-            PsiTherm_View.CreateHeatArea(Polygon_2, Material_2, False, PsiTherm.eMeshDensity.gross, False)
+            PsiTherm_View.CreateHeatArea(Polygon_2, Material_2, False, PsiTherm.eMeshDensity.CoarseMesh, False)
 
             Daemmung_einfuegen(PsiTherm_View, Punkt(1),
                                               Punkt(2),
@@ -81,7 +81,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_3.AddPoint(Punkt(8))
             Polygon_3.AddPoint(Punkt(4))
             Polygon_3.AddPoint(Punkt(9))
-            PsiTherm_View.CreateHeatArea(Polygon_3, Material_2, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_3, Material_2, False, PsiTherm.eMeshDensity.FineMesh, False)
 
 
             Daemmung_einfuegen(PsiTherm_View, Punkt(8),
@@ -101,14 +101,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_4.AddPoint(Punkt(106))
             Polygon_4.AddPoint(Punkt(109))
             Polygon_4.AddPoint(Punkt(103))
-            PsiTherm_View.CreateHeatArea(Polygon_4, Material_1, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_4, Material_1, False, PsiTherm.eMeshDensity.FineMesh, False)
 
             Dim Polygon_5 As New CyMath.Geo2D.Poly2
             Polygon_5.AddPoint(Punkt(101))
             Polygon_5.AddPoint(Punkt(102))
             Polygon_5.AddPoint(Punkt(108))
             Polygon_5.AddPoint(Punkt(105))
-            PsiTherm_View.CreateHeatArea(Polygon_5, Material_2, False, PsiTherm.eMeshDensity.gross, False)
+            PsiTherm_View.CreateHeatArea(Polygon_5, Material_2, False, PsiTherm.eMeshDensity.CoarseMesh, False)
 
             Daemmung_einfuegen(PsiTherm_View, Punkt(101),
                                               Punkt(102),
@@ -120,7 +120,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_6.AddPoint(Punkt(108))
             Polygon_6.AddPoint(Punkt(104))
             Polygon_6.AddPoint(Punkt(109))
-            PsiTherm_View.CreateHeatArea(Polygon_6, Material_2, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_6, Material_2, False, PsiTherm.eMeshDensity.FineMesh, False)
 
 
             Daemmung_einfuegen(PsiTherm_View, Punkt(108),
@@ -142,42 +142,42 @@ Partial Public Class Form_Waermebruecke_bauen
             Polygon_7.AddPoint(Punkt(16))
             Polygon_7.AddPoint(Punkt(17))
             Polygon_7.AddPoint(Punkt(18))
-            PsiTherm_View.CreateHeatArea(Polygon_7, Material_3, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_7, Material_3, False, PsiTherm.eMeshDensity.VeryFineMesh, False)
 
             Dim Polygon_Rechteck_1 As New CyMath.Geo2D.Poly2
             Polygon_Rechteck_1.AddPoint(Punkt(20))
             Polygon_Rechteck_1.AddPoint(Punkt(21))
             Polygon_Rechteck_1.AddPoint(Punkt(22))
             Polygon_Rechteck_1.AddPoint(Punkt(23))
-            PsiTherm_View.CreateHeatArea(Polygon_Rechteck_1, Material_4, False, PsiTherm.eMeshDensity.gross, False)
+            PsiTherm_View.CreateHeatArea(Polygon_Rechteck_1, Material_4, False, PsiTherm.eMeshDensity.CoarseMesh, False)
 
             Dim Polygon_Rechteck_2 As New CyMath.Geo2D.Poly2
             Polygon_Rechteck_2.AddPoint(Punkt(60))
             Polygon_Rechteck_2.AddPoint(Punkt(61))
             Polygon_Rechteck_2.AddPoint(Punkt(62))
             Polygon_Rechteck_2.AddPoint(Punkt(63))
-            PsiTherm_View.CreateHeatArea(Polygon_Rechteck_2, Material_4, False, PsiTherm.eMeshDensity.gross, False)
+            PsiTherm_View.CreateHeatArea(Polygon_Rechteck_2, Material_4, False, PsiTherm.eMeshDensity.CoarseMesh, False)
 
             Dim Polygon_8 As New CyMath.Geo2D.Poly2
             Polygon_8.AddPoint(Punkt(30))
             Polygon_8.AddPoint(Punkt(31))
             Polygon_8.AddPoint(Punkt(32))
             Polygon_8.AddPoint(Punkt(33))
-            PsiTherm_View.CreateHeatArea(Polygon_8, Material_5, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_8, Material_5, False, PsiTherm.eMeshDensity.VeryFineMesh, False)
 
             Dim Polygon_8_unten As New CyMath.Geo2D.Poly2
             Polygon_8_unten.AddPoint(Punkt(50))
             Polygon_8_unten.AddPoint(Punkt(51))
             Polygon_8_unten.AddPoint(Punkt(52))
             Polygon_8_unten.AddPoint(Punkt(53))
-            PsiTherm_View.CreateHeatArea(Polygon_8_unten, Material_5, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_8_unten, Material_5, False, PsiTherm.eMeshDensity.VeryFineMesh, False)
 
             Dim Polygon_9 As New CyMath.Geo2D.Poly2
             Polygon_9.AddPoint(Punkt(16))
             Polygon_9.AddPoint(Punkt(17))
             Polygon_9.AddPoint(Punkt(43))
             Polygon_9.AddPoint(Punkt(42))
-            PsiTherm_View.CreateHeatArea(Polygon_9, Material_6, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiTherm_View.CreateHeatArea(Polygon_9, Material_6, False, PsiTherm.eMeshDensity.VeryFineMesh, False)
 
             ' The four-point form places insulation over the same points as Polygon_9.
             Daemmung_einfuegen(PsiTherm_View, Punkt(17),
@@ -190,29 +190,29 @@ Partial Public Class Form_Waermebruecke_bauen
             Boundary_1.AddPoint(Punkt(15))
             Boundary_1.AddPoint(Punkt(18))
             ' Ground boundary along the single segment Punkt(15) to Punkt(18).
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.earth, Boundary_1, RB_Erdreich_3_Farbe, RB_Erdreich_3_Text, RB_Erdreich_3_Psi_Temp, RB_Erdreich_3_Psi_Rs, RB_Erdreich_3_f_Temp, RB_Erdreich_3_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Erdreich, Boundary_1, RB_Erdreich_3_Farbe, RB_Erdreich_3_Text, RB_Erdreich_3_Psi_Temp, RB_Erdreich_3_Psi_Rs, RB_Erdreich_3_f_Temp, RB_Erdreich_3_f_Rs)
 
             Dim Boundary_2 As New CyMath.Geo2D.Poly2
             Boundary_2.AddPoint(Punkt(103))
             Boundary_2.AddPoint(Punkt(101))
             ' Boundaries 2 and 3 take the Innen_3 values, while boundaries 4 and 5 take the
             ' Innen_2 values, so swapping them changes the inside surface resistances.
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_2, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Boundary_3 As New CyMath.Geo2D.Poly2
             Boundary_3.AddPoint(Punkt(1))
             Boundary_3.AddPoint(Punkt(3))
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_3, RB_Innen_3_Farbe, RB_Innen_3_Text, RB_Innen_3_Psi_Temp, RB_Innen_3_Psi_Rs, RB_Innen_3_f_Temp, RB_Innen_3_f_Rs)
 
             Dim Boundary_4 As New CyMath.Geo2D.Poly2
             Boundary_4.AddPoint(Punkt(101))
             Boundary_4.AddPoint(Punkt(62))
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim Boundary_5 As New CyMath.Geo2D.Poly2
             Boundary_5.AddPoint(Punkt(1))
             Boundary_5.AddPoint(Punkt(23))
-            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.inside, Boundary_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiTherm_View.CreateHeatBoundary(PsiTherm.BoundaryType.Innen, Boundary_5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim U1_Section_1 As Vector2
             Dim U1_Section_2 As Vector2
@@ -228,15 +228,15 @@ Partial Public Class Form_Waermebruecke_bauen
             Select Case Temperaturauswahl
 
                 Case 0, 1
-                    PsiTherm_View.CalculationType = PsiTherm.eCalculationType.psiValue
+                    PsiTherm_View.CalculationType = PsiTherm.eCalculationType.Annual
                 Case 2
-                    PsiTherm_View.CalculationType = PsiTherm.eCalculationType.fRSI
+                    PsiTherm_View.CalculationType = PsiTherm.eCalculationType.Steady
 
             End Select
 
             ' Outside 7.5 and inside 20.0 are set for every calculation type, including steady
             ' state.
-            PsiTherm_View.SetClimateData(PsiTherm.eTypeOfClimateData.freeDefination, Aussentemperatur, 20.0)
+            PsiTherm_View.SetClimateData(PsiTherm.eTypeOfClimateData.Celsius, Aussentemperatur, 20.0)
 
             ' The dimension chain is added only for the annual selections 0 and 1, not for steady
             ' state.

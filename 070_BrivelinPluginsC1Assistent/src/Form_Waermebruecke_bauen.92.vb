@@ -58,14 +58,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(6))
             Poly.AddPoint(Punkt(9))
             Poly.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatArea(Poly, Area, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Area, False, PsiTherm.eMeshDensity.Dense, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(1))
             Poly.AddPoint(Punkt(2))
             Poly.AddPoint(Punkt(8))
             Poly.AddPoint(Punkt(5))
-            PsiDetail.CreateHeatArea(Poly, Daemmung_1, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, Daemmung_1, False, PsiTherm.eMeshDensity.Standard, False)
             Daemmung_einfuegen(PsiDetail, Punkt(1), Punkt(2), Punkt(5))
 
             Poly = New Poly2
@@ -73,7 +73,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(8))
             Poly.AddPoint(Punkt(4))
             Poly.AddPoint(Punkt(9))
-            PsiDetail.CreateHeatArea(Poly, Daemmung_2, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Daemmung_2, False, PsiTherm.eMeshDensity.Dense, False)
             ' Two three-point hatches together cover the quadrilateral 6-8-4-9, split through
             ' Punkt(10). Both calls are needed to fill the whole area.
             Daemmung_einfuegen(PsiDetail, Punkt(8), Punkt(4), Punkt(10))
@@ -84,21 +84,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(21))
             Poly.AddPoint(Punkt(22))
             Poly.AddPoint(Punkt(23))
-            PsiDetail.CreateHeatArea(Poly, Holz_1, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Holz_1, False, PsiTherm.eMeshDensity.Dense, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(30))
             Poly.AddPoint(Punkt(31))
             Poly.AddPoint(Punkt(32))
             Poly.AddPoint(Punkt(33))
-            PsiDetail.CreateHeatArea(Poly, AAW_unten, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, AAW_unten, False, PsiTherm.eMeshDensity.Standard, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(35))
             Poly.AddPoint(Punkt(36))
             Poly.AddPoint(Punkt(37))
             Poly.AddPoint(Punkt(38))
-            PsiDetail.CreateHeatArea(Poly, AD_oben, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, AD_oben, False, PsiTherm.eMeshDensity.Standard, False)
             Daemmung_einfuegen(PsiDetail, Punkt(35), Punkt(36), Punkt(37))
 
             Poly = New Poly2
@@ -107,7 +107,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(45))
             Poly.AddPoint(Punkt(46))
             Poly.AddPoint(Punkt(47))
-            PsiDetail.CreateHeatArea(Poly, Sparren, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Sparren, False, PsiTherm.eMeshDensity.VeryDense, False)
             ' The hatch takes its corners in its own order (43, 45, 47, 46), not the order of the
             ' polygon above. Keep both lists in step when moving these points.
             Daemmung_einfuegen(PsiDetail, Punkt(43), Punkt(45), Punkt(47), Punkt(46))
@@ -124,35 +124,35 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(53))
             ' This is the only area created with True as the third argument. Its outline has nine
             ' corners.
-            PsiDetail.CreateHeatArea(Poly, Material_0, True, PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Material_0, True, PsiTherm.eMeshDensity.VeryDense, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(55))
             Poly.AddPoint(Punkt(56))
             Poly.AddPoint(Punkt(58))
             Poly.AddPoint(Punkt(57))
-            PsiDetail.CreateHeatArea(Poly, Putz, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, Putz, False, PsiTherm.eMeshDensity.Standard, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(45))
             Poly.AddPoint(Punkt(55))
             Poly.AddPoint(Punkt(57))
             Poly.AddPoint(Punkt(44))
-            PsiDetail.CreateHeatArea(Poly, Gipskarton, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, Gipskarton, False, PsiTherm.eMeshDensity.Standard, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(70))
             Poly.AddPoint(Punkt(71))
             Poly.AddPoint(Punkt(72))
             Poly.AddPoint(Punkt(73))
-            PsiDetail.CreateHeatArea(Poly, Holz_3, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Holz_3, False, PsiTherm.eMeshDensity.Dense, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(80))
             Poly.AddPoint(Punkt(81))
             Poly.AddPoint(Punkt(82))
             Poly.AddPoint(Punkt(83))
-            PsiDetail.CreateHeatArea(Poly, AD_unten, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, AD_unten, False, PsiTherm.eMeshDensity.Dense, False)
             Daemmung_einfuegen(PsiDetail, Punkt(80), Punkt(83), Punkt(81), Punkt(82))
 
             Poly = New Poly2
@@ -160,7 +160,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(86))
             Poly.AddPoint(Punkt(87))
             Poly.AddPoint(Punkt(88))
-            PsiDetail.CreateHeatArea(Poly, AD_unten, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, AD_unten, False, PsiTherm.eMeshDensity.Dense, False)
             Daemmung_einfuegen(PsiDetail, Punkt(85), Punkt(86), Punkt(88), Punkt(87))
 
             Poly = New Poly2
@@ -168,7 +168,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(111))
             Poly.AddPoint(Punkt(112))
             Poly.AddPoint(Punkt(113))
-            PsiDetail.CreateHeatArea(Poly, AD_oben, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, AD_oben, False, PsiTherm.eMeshDensity.Dense, False)
             Daemmung_einfuegen(PsiDetail, Punkt(110), Punkt(113), Punkt(111))
 
             Poly = New Poly2
@@ -176,41 +176,41 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(121))
             Poly.AddPoint(Punkt(122))
             Poly.AddPoint(Punkt(123))
-            PsiDetail.CreateHeatArea(Poly, Holz_3, False, PsiTherm.eMeshDensity.tenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Holz_3, False, PsiTherm.eMeshDensity.Dense, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(130))
             Poly.AddPoint(Punkt(131))
             Poly.AddPoint(Punkt(132))
             Poly.AddPoint(Punkt(133))
-            PsiDetail.CreateHeatArea(Poly, Holz_4, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, Holz_4, False, PsiTherm.eMeshDensity.Standard, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(150))
             Poly.AddPoint(Punkt(151))
             Poly.AddPoint(Punkt(152))
             Poly.AddPoint(Punkt(153))
-            PsiDetail.CreateHeatArea(Poly, Holz_2, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, Holz_2, False, PsiTherm.eMeshDensity.Standard, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(160))
             Poly.AddPoint(Punkt(161))
             Poly.AddPoint(Punkt(162))
             Poly.AddPoint(Punkt(163))
-            PsiDetail.CreateHeatArea(Poly, Holz_3, False, PsiTherm.eMeshDensity.veryTenuous, False)
+            PsiDetail.CreateHeatArea(Poly, Holz_3, False, PsiTherm.eMeshDensity.VeryDense, False)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(170))
             Poly.AddPoint(Punkt(171))
             Poly.AddPoint(Punkt(172))
             Poly.AddPoint(Punkt(173))
-            PsiDetail.CreateHeatArea(Poly, Holz_4, False, PsiTherm.eMeshDensity.middle, False)
+            PsiDetail.CreateHeatArea(Poly, Holz_4, False, PsiTherm.eMeshDensity.Standard, False)
 
             'Temperaturen anlegen
             Poly = New Poly2
             Poly.AddPoint(Punkt(130))
             Poly.AddPoint(Punkt(170))
-            PsiDetail.CreateHeatBoundary(BoundaryType.outside, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.OutPsi, Poly, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Poly = New Poly2
             ' Both outer boundaries start at Punkt(130), so the two outer conditions meet at that
@@ -221,7 +221,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(88))
             Poly.AddPoint(Punkt(82))
             Poly.AddPoint(Punkt(46))
-            PsiDetail.CreateHeatBoundary(BoundaryType.outside, Poly, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.OutPsi, Poly, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Poly = New Poly2
             ' Both inner boundaries start at Punkt(1), which is also a corner of the insulation
@@ -229,12 +229,12 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(1))
             Poly.AddPoint(Punkt(58))
             Poly.AddPoint(Punkt(56))
-            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.InPsi, Poly, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             Poly = New Poly2
             Poly.AddPoint(Punkt(1))
             Poly.AddPoint(Punkt(3))
-            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.InPsi, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' This second inner line reuses the RB_Innen_2 parameter set, so changing those fields
             ' affects both lines.
@@ -242,7 +242,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Poly.AddPoint(Punkt(23))
             Poly.AddPoint(Punkt(152))
             Poly.AddPoint(Punkt(151))
-            PsiDetail.CreateHeatBoundary(BoundaryType.inside, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            PsiDetail.CreateHeatBoundary(BoundaryType.InPsi, Poly, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             Dim StartPunkt As Vector2 = Punkt(200)
             Dim EndPunkt As Vector2 = Punkt(201)
@@ -266,9 +266,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' value leaves CalculationType as CreatePsiThermView set it.
             Select Case intBerechungsart
                 Case 0, 1
-                    PsiDetail.CalculationType = PsiTherm.eCalculationType.psiValue
+                    PsiDetail.CalculationType = PsiTherm.eCalculationType.Two_dim_Heat_flow
                 Case 2
-                    PsiDetail.CalculationType = PsiTherm.eCalculationType.fRSI
+                    PsiDetail.CalculationType = PsiTherm.eCalculationType.Two_dim_Heat_flow_with_Fsi
             End Select
 
             ' Dimension chains are drawn only for types 0 and 1. All four use the same -0.3

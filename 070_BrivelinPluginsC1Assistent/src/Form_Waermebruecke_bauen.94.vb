@@ -86,7 +86,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich0.AddPoint(Punkt(3))
                 ' Points go around the outline in order. Swapping two of them gives a crossed
                 ' polygon.
-                DetailElement.CreateHeatArea(Wärmeflussbereich0, Material_Waermebruecke_9, False, eMeshDensity.tenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich0, Material_Waermebruecke_9, False, eMeshDensity.High)
 
                 ' Raumseite-Daemmung-+-Estrich--------------------------
                 Dim Wärmeflussbereich1 As New Geo2D.Poly2
@@ -103,7 +103,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich2.AddPoint(Punkt(8))
                 Wärmeflussbereich2.AddPoint(Punkt(4))
                 Wärmeflussbereich2.AddPoint(Punkt(9))
-                DetailElement.CreateHeatArea(Wärmeflussbereich2, Material_Waermebruecke_8, False, eMeshDensity.tenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich2, Material_Waermebruecke_8, False, eMeshDensity.High)
                 Daemmung_einfuegen(DetailElement, Punkt(8), Punkt(4), Punkt(10))
                 Daemmung_einfuegen(DetailElement, Punkt(7), Punkt(10), Punkt(9))
 
@@ -115,7 +115,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich3.AddPoint(Punkt(22))
                 Wärmeflussbereich3.AddPoint(Punkt(23))
                 ' The cantilever areas use VeryHigh mesh density and the outer areas mostly Low.
-                DetailElement.CreateHeatArea(Wärmeflussbereich3, Material_Waermebruecke_5, False, eMeshDensity.veryTenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich3, Material_Waermebruecke_5, False, eMeshDensity.VeryHigh)
 
                 ' Daemmung -------------------
                 Dim Wärmeflussbereich7 As New Geo2D.Poly2
@@ -131,7 +131,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich8.AddPoint(Punkt(36))
                 Wärmeflussbereich8.AddPoint(Punkt(37))
                 Wärmeflussbereich8.AddPoint(Punkt(38))
-                DetailElement.CreateHeatArea(Wärmeflussbereich8, Material_RB3, False, eMeshDensity.gross)
+                DetailElement.CreateHeatArea(Wärmeflussbereich8, Material_RB3, False, eMeshDensity.Low)
                 Daemmung_einfuegen(DetailElement, Punkt(35), Punkt(36), Punkt(37))
 
                 ' Kragplatte--------------------------------------- 
@@ -141,7 +141,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich9.AddPoint(Punkt(45))
                 Wärmeflussbereich9.AddPoint(Punkt(46))
                 Wärmeflussbereich9.AddPoint(Punkt(47))
-                DetailElement.CreateHeatArea(Wärmeflussbereich9, Material_Waermebruecke_7, False, eMeshDensity.veryTenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich9, Material_Waermebruecke_7, False, eMeshDensity.VeryHigh)
                 ' The point order here differs from the outline order of the area above it, so the
                 ' two point lists are not interchangeable.
                 Daemmung_einfuegen(DetailElement, Punkt(43), Punkt(45), Punkt(47), Punkt(46))
@@ -160,7 +160,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich4.AddPoint(Punkt(53))
                 ' Only the balcony area passes True here. Its outline runs through nine points and
                 ' shares corners 42 and 54 with no other area shown.
-                DetailElement.CreateHeatArea(Wärmeflussbereich4, Material_Balkon, True, eMeshDensity.veryTenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich4, Material_Balkon, True, eMeshDensity.VeryHigh)
 
                 ' Estrich
                 Dim Wärmeflussbereich5 As New Geo2D.Poly2
@@ -168,7 +168,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich5.AddPoint(Punkt(56))
                 Wärmeflussbereich5.AddPoint(Punkt(58))
                 Wärmeflussbereich5.AddPoint(Punkt(57))
-                DetailElement.CreateHeatArea(Wärmeflussbereich5, Material_Waermebruecke_1, False, eMeshDensity.gross)
+                DetailElement.CreateHeatArea(Wärmeflussbereich5, Material_Waermebruecke_1, False, eMeshDensity.Low)
 
                 ' Kragplatte
                 Dim Wärmeflussbereich6 As New Geo2D.Poly2
@@ -176,7 +176,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich6.AddPoint(Punkt(55))
                 Wärmeflussbereich6.AddPoint(Punkt(57))
                 Wärmeflussbereich6.AddPoint(Punkt(44))
-                DetailElement.CreateHeatArea(Wärmeflussbereich6, Material_Waermebruecke_10, False, eMeshDensity.gross)
+                DetailElement.CreateHeatArea(Wärmeflussbereich6, Material_Waermebruecke_10, False, eMeshDensity.Low)
 
                 ' --- Seitenansicht rechts; Bereich 1
                 ' Innenputz
@@ -185,7 +185,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich10.AddPoint(Punkt(71))
                 Wärmeflussbereich10.AddPoint(Punkt(72))
                 Wärmeflussbereich10.AddPoint(Punkt(73))
-                DetailElement.CreateHeatArea(Wärmeflussbereich10, Material_Waermebruecke_4, False, eMeshDensity.tenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich10, Material_Waermebruecke_4, False, eMeshDensity.High)
 
                 ' Gipskarton
                 Dim Wärmeflussbereich11 As New Geo2D.Poly2
@@ -193,7 +193,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich11.AddPoint(Punkt(81))
                 Wärmeflussbereich11.AddPoint(Punkt(82))
                 Wärmeflussbereich11.AddPoint(Punkt(83))
-                DetailElement.CreateHeatArea(Wärmeflussbereich11, Material_RB2, False, eMeshDensity.tenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich11, Material_RB2, False, eMeshDensity.High)
                 Daemmung_einfuegen(DetailElement, Punkt(80), Punkt(83), Punkt(81), Punkt(82))
 
                 ' Aussenwand + Putz
@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich12.AddPoint(Punkt(86))
                 Wärmeflussbereich12.AddPoint(Punkt(87))
                 Wärmeflussbereich12.AddPoint(Punkt(88))
-                DetailElement.CreateHeatArea(Wärmeflussbereich12, Material_RB2, False, eMeshDensity.tenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich12, Material_RB2, False, eMeshDensity.High)
                 Daemmung_einfuegen(DetailElement, Punkt(85), Punkt(86), Punkt(88), Punkt(87))
 
                 ' --- Seitenansicht links; Bereich 2
@@ -212,7 +212,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich13.AddPoint(Punkt(131))
                 Wärmeflussbereich13.AddPoint(Punkt(132))
                 Wärmeflussbereich13.AddPoint(Punkt(133))
-                DetailElement.CreateHeatArea(Wärmeflussbereich13, Material_Waermebruecke_3, False, eMeshDensity.gross)
+                DetailElement.CreateHeatArea(Wärmeflussbereich13, Material_Waermebruecke_3, False, eMeshDensity.Low)
 
                 ' Raumseite-Aussenwand
                 Dim Wärmeflussbereich14 As New Geo2D.Poly2
@@ -220,7 +220,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich14.AddPoint(Punkt(151))
                 Wärmeflussbereich14.AddPoint(Punkt(152))
                 Wärmeflussbereich14.AddPoint(Punkt(153))
-                DetailElement.CreateHeatArea(Wärmeflussbereich14, Material_Waermebruecke_2, False, eMeshDensity.gross)
+                DetailElement.CreateHeatArea(Wärmeflussbereich14, Material_Waermebruecke_2, False, eMeshDensity.Low)
 
                 ' Raumseite-Boden-+-Gehbelag-wandnah
                 Dim Wärmeflussbereich15 As New Geo2D.Poly2
@@ -228,7 +228,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich15.AddPoint(Punkt(161))
                 Wärmeflussbereich15.AddPoint(Punkt(162))
                 Wärmeflussbereich15.AddPoint(Punkt(163))
-                DetailElement.CreateHeatArea(Wärmeflussbereich15, Material_Waermebruecke_4, False, eMeshDensity.veryTenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich15, Material_Waermebruecke_4, False, eMeshDensity.VeryHigh)
 
                 ' Außenputz
                 Dim Wärmeflussbereich16 As New Geo2D.Poly2
@@ -236,7 +236,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich16.AddPoint(Punkt(181))
                 Wärmeflussbereich16.AddPoint(Punkt(182))
                 Wärmeflussbereich16.AddPoint(Punkt(183))
-                DetailElement.CreateHeatArea(Wärmeflussbereich16, Material_Waermebruecke_6, False, eMeshDensity.tenuous)
+                DetailElement.CreateHeatArea(Wärmeflussbereich16, Material_Waermebruecke_6, False, eMeshDensity.High)
                 Daemmung_einfuegen(DetailElement, Punkt(180), Punkt(183), Punkt(181), Punkt(182))
 
                 ' Holzwand (dünner)
@@ -245,7 +245,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Wärmeflussbereich17.AddPoint(Punkt(171))
                 Wärmeflussbereich17.AddPoint(Punkt(172))
                 Wärmeflussbereich17.AddPoint(Punkt(173))
-                DetailElement.CreateHeatArea(Wärmeflussbereich17, Material_Waermebruecke_3, False, eMeshDensity.gross)
+                DetailElement.CreateHeatArea(Wärmeflussbereich17, Material_Waermebruecke_3, False, eMeshDensity.Low)
 
                 ' *** Randbedingungen ***
 
@@ -255,7 +255,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Punkt(130), and both inner edges start at Punkt(1).
                 Grenze1.AddPoint(Punkt(130))
                 Grenze1.AddPoint(Punkt(170))
-                DetailElement.CreateHeatBoundary(BoundaryType.outside, Grenze1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.Thermal1, Grenze1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
                 ' Aussen-2
                 Dim Grenze2 As New Geo2D.Poly2
@@ -267,7 +267,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Grenze2.AddPoint(Punkt(88))
                 Grenze2.AddPoint(Punkt(82))
                 Grenze2.AddPoint(Punkt(46))
-                DetailElement.CreateHeatBoundary(BoundaryType.outside, Grenze2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.Thermal1, Grenze2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
                 ' Innen-1 
                 Dim Grenze3 As New Geo2D.Poly2
@@ -276,13 +276,13 @@ Partial Public Class Form_Waermebruecke_bauen
                 Grenze3.AddPoint(Punkt(1))
                 Grenze3.AddPoint(Punkt(58))
                 Grenze3.AddPoint(Punkt(56))
-                DetailElement.CreateHeatBoundary(BoundaryType.inside, Grenze3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.IsoThermal1, Grenze3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
                 ' Innen-2  
                 Dim Grenze4 As New Geo2D.Poly2
                 Grenze4.AddPoint(Punkt(1))
                 Grenze4.AddPoint(Punkt(3))
-                DetailElement.CreateHeatBoundary(BoundaryType.inside, Grenze4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.IsoThermal1, Grenze4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                 ' This lower inner edge has no own settings and reuses every Innen-2 value, so
                 ' changing Innen-2 changes both edges.
@@ -290,7 +290,7 @@ Partial Public Class Form_Waermebruecke_bauen
                 Grenze5.AddPoint(Punkt(23))
                 Grenze5.AddPoint(Punkt(152))
                 Grenze5.AddPoint(Punkt(151))
-                DetailElement.CreateHeatBoundary(BoundaryType.inside, Grenze5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+                DetailElement.CreateHeatBoundary(BoundaryType.IsoThermal1, Grenze5, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
                 ' *** U-Wert Abschnitte ***
 
@@ -306,11 +306,11 @@ Partial Public Class Form_Waermebruecke_bauen
                     ' Any other value leaves CalculationType as the view created it.
                     Case 0, 1
                         ' ohne Wärmebrücken-Effekt
-                        DetailElement.CalculationType = eCalculationType.psiValue
+                        DetailElement.CalculationType = eCalculationType.WithoutLinearThermalBridge
 
                     Case 2
                         ' mit Wärmebrücken-Effekt
-                        DetailElement.CalculationType = eCalculationType.fRSI
+                        DetailElement.CalculationType = eCalculationType.WithLinearThermalBridge
 
                 End Select
 

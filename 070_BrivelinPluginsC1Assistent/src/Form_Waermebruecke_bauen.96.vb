@@ -92,14 +92,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(3))
             ' Points are added in the order given, so that order sets the outline; swapping two
             ' points changes the polygon's shape.
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_108004_Zone_1, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_108004_Zone_1, False, eMeshDensity.Normal_1, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(1))
             Heat_Area.AddPoint(Punkt(2))
             Heat_Area.AddPoint(Punkt(8))
             Heat_Area.AddPoint(Punkt(5))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_108004_Zone_2, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_108004_Zone_2, False, eMeshDensity.VeryCoarse_0, False)
             Daemmung_einfuegen(View, Punkt(1), Punkt(2), Punkt(5))
 
 
@@ -108,7 +108,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(8))
             Heat_Area.AddPoint(Punkt(4))
             Heat_Area.AddPoint(Punkt(9))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_108004_Zone_3, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_108004_Zone_3, False, eMeshDensity.Normal_1, False)
             Daemmung_einfuegen(View, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(View, Punkt(7), Punkt(10), Punkt(9))
 
@@ -118,14 +118,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(21))
             Heat_Area.AddPoint(Punkt(22))
             Heat_Area.AddPoint(Punkt(23))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Betondecke, False, eMeshDensity.tenuous, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Betondecke, False, eMeshDensity.Fine_2, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(30))
             Heat_Area.AddPoint(Punkt(31))
             Heat_Area.AddPoint(Punkt(32))
             Heat_Area.AddPoint(Punkt(33))
-            View.CreateHeatArea(Heat_Area, Mat_Holzschalung, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Holzschalung, False, eMeshDensity.VeryCoarse_0, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(40))
@@ -137,7 +137,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(47))
             Heat_Area.AddPoint(Punkt(48))
             ' This outline has eight points and skips Punkt(41).
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Holz, False, eMeshDensity.tenuous, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Holz, False, eMeshDensity.Fine_2, False)
             Daemmung_einfuegen(View, Punkt(42), Punkt(46), Punkt(48), Punkt(47))
 
             Heat_Area = New Poly2()
@@ -146,21 +146,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(53))
             Heat_Area.AddPoint(Punkt(54))
             ' This is the only area here that passes True as the third argument.
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_107003_Zone_1, True, eMeshDensity.tenuous, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_107003_Zone_1, True, eMeshDensity.Fine_2, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(55))
             Heat_Area.AddPoint(Punkt(56))
             Heat_Area.AddPoint(Punkt(58))
             Heat_Area.AddPoint(Punkt(57))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Mauerwerk, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Mauerwerk, False, eMeshDensity.VeryCoarse_0, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(46))
             Heat_Area.AddPoint(Punkt(55))
             Heat_Area.AddPoint(Punkt(57))
             Heat_Area.AddPoint(Punkt(45))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Gipskartonplatte, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Gipskartonplatte, False, eMeshDensity.VeryCoarse_0, False)
 
 
             Heat_Area = New Poly2()
@@ -168,21 +168,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(81))
             Heat_Area.AddPoint(Punkt(82))
             Heat_Area.AddPoint(Punkt(83))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.Normal_1, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(85))
             Heat_Area.AddPoint(Punkt(86))
             Heat_Area.AddPoint(Punkt(87))
             Heat_Area.AddPoint(Punkt(88))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.Normal_1, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(90))
             Heat_Area.AddPoint(Punkt(91))
             Heat_Area.AddPoint(Punkt(92))
             Heat_Area.AddPoint(Punkt(93))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_korrekte_Dicke, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_korrekte_Dicke, False, eMeshDensity.Normal_1, False)
 
             ' This outline has five corners, shared with the timber area above at Punkt(42) and
             ' Punkt(44).
@@ -192,7 +192,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(44))
             Heat_Area.AddPoint(Punkt(42))
             Heat_Area.AddPoint(Punkt(31))
-            View.CreateHeatArea(Heat_Area, Mat_Holzschalung_Bereich, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Holzschalung_Bereich, False, eMeshDensity.Normal_1, False)
             Daemmung_einfuegen(View, Punkt(81), Punkt(44), Punkt(80), Punkt(43))
 
             Heat_Area = New Poly2()
@@ -200,7 +200,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(111))
             Heat_Area.AddPoint(Punkt(112))
             Heat_Area.AddPoint(Punkt(113))
-            View.CreateHeatArea(Heat_Area, Mat_Holzschalung_Bereich, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Holzschalung_Bereich, False, eMeshDensity.Normal_1, False)
             Daemmung_einfuegen(View, Punkt(111), Punkt(112), Punkt(110), Punkt(113))
 
             Heat_Area = New Poly2()
@@ -208,7 +208,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(116))
             Heat_Area.AddPoint(Punkt(117))
             Heat_Area.AddPoint(Punkt(118))
-            View.CreateHeatArea(Heat_Area, Mat_Holzschalung_Bereich, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Holzschalung_Bereich, False, eMeshDensity.Normal_1, False)
             Daemmung_einfuegen(View, Punkt(116), Punkt(117), Punkt(115), Punkt(118))
 
             Heat_Area = New Poly2()
@@ -216,49 +216,49 @@ Partial Public Class Form_Waermebruecke_bauen
             Heat_Area.AddPoint(Punkt(121))
             Heat_Area.AddPoint(Punkt(122))
             Heat_Area.AddPoint(Punkt(123))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.Normal_1, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(125))
             Heat_Area.AddPoint(Punkt(126))
             Heat_Area.AddPoint(Punkt(127))
             Heat_Area.AddPoint(Punkt(128))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.middle, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.Normal_1, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(130))
             Heat_Area.AddPoint(Punkt(131))
             Heat_Area.AddPoint(Punkt(132))
             Heat_Area.AddPoint(Punkt(133))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Beton, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Beton, False, eMeshDensity.VeryCoarse_0, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(70))
             Heat_Area.AddPoint(Punkt(71))
             Heat_Area.AddPoint(Punkt(72))
             Heat_Area.AddPoint(Punkt(73))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Daemmung, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Daemmung, False, eMeshDensity.VeryCoarse_0, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(150))
             Heat_Area.AddPoint(Punkt(151))
             Heat_Area.AddPoint(Punkt(152))
             Heat_Area.AddPoint(Punkt(153))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Daemmung, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Daemmung, False, eMeshDensity.VeryCoarse_0, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(160))
             Heat_Area.AddPoint(Punkt(161))
             Heat_Area.AddPoint(Punkt(162))
             Heat_Area.AddPoint(Punkt(163))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.tenuous, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Mauerwerk, False, eMeshDensity.Fine_2, False)
 
             Heat_Area = New Poly2()
             Heat_Area.AddPoint(Punkt(170))
             Heat_Area.AddPoint(Punkt(171))
             Heat_Area.AddPoint(Punkt(172))
             Heat_Area.AddPoint(Punkt(173))
-            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Beton, False, eMeshDensity.gross, False)
+            View.CreateHeatArea(Heat_Area, Mat_Waermebruecke_Innenputz_Beton, False, eMeshDensity.VeryCoarse_0, False)
 
             Dim Poly As Poly2
             Poly = New Poly2()
@@ -299,9 +299,9 @@ Partial Public Class Form_Waermebruecke_bauen
             ' Values other than 0, 1 and 2 leave CalculationType as the view has it.
             Select Case Berechnungsart
                 Case 0, 1 'Innendämmung, Außendämmung
-                    View.CalculationType = eCalculationType.psiValue
+                    View.CalculationType = eCalculationType.UValue
                 Case 2 'Verbund
-                    View.CalculationType = eCalculationType.fRSI
+                    View.CalculationType = eCalculationType.UValue_and_Psi
             End Select
 
             ' Same range as Case 0, 1, so dimension chains appear only for the U-value-only types

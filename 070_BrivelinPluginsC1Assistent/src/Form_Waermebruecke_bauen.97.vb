@@ -352,7 +352,7 @@ Partial Public Class Form_Waermebruecke_bauen
             EPS_Dämmung.AddPoint(Punkt(6))
             EPS_Dämmung.AddPoint(Punkt(9))
             EPS_Dämmung.AddPoint(Punkt(3))
-            Detail.CreateHeatArea(EPS_Dämmung, EPS, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(EPS_Dämmung, EPS, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Fein, False)
 
             ' Together with EPS_Dämmung and keil this fills the rectangle 1-2-4-3: a strip 0.02
             ' wide plus the two parts to its right.
@@ -361,7 +361,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Dämmung_mehrteilig_oben.AddPoint(Punkt(2))
             Dämmung_mehrteilig_oben.AddPoint(Punkt(8))
             Dämmung_mehrteilig_oben.AddPoint(Punkt(5))
-            Detail.CreateHeatArea(Dämmung_mehrteilig_oben, EPS2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Dämmung_mehrteilig_oben, EPS2, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
             Daemmung_einfuegen(Detail, Punkt(1), Punkt(2), Punkt(5))
 
             Dim keil As New Poly2()
@@ -369,7 +369,7 @@ Partial Public Class Form_Waermebruecke_bauen
             keil.AddPoint(Punkt(8))
             keil.AddPoint(Punkt(4))
             keil.AddPoint(Punkt(9))
-            Detail.CreateHeatArea(keil, EPS3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(keil, EPS3, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Fein, False)
             Daemmung_einfuegen(Detail, Punkt(8), Punkt(4), Punkt(10))
             Daemmung_einfuegen(Detail, Punkt(7), Punkt(10), Punkt(9))
 
@@ -380,14 +380,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Konsole_D6.AddPoint(Punkt(21))
             Konsole_D6.AddPoint(Punkt(22))
             Konsole_D6.AddPoint(Punkt(23))
-            Detail.CreateHeatArea(Konsole_D6, Stahl, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(Konsole_D6, Stahl, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Superfein, False)
 
             Dim MDF3000Material As New Poly2()
             MDF3000Material.AddPoint(Punkt(30))
             MDF3000Material.AddPoint(Punkt(31))
             MDF3000Material.AddPoint(Punkt(32))
             MDF3000Material.AddPoint(Punkt(33))
-            Detail.CreateHeatArea(MDF3000Material, unsichtbar, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(MDF3000Material, unsichtbar, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Fein, False)
 
             Dim Folie_mehrteilig As New Poly2()
             Folie_mehrteilig.AddPoint(Punkt(40))
@@ -398,7 +398,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Folie_mehrteilig.AddPoint(Punkt(46))
             Folie_mehrteilig.AddPoint(Punkt(47))
             Folie_mehrteilig.AddPoint(Punkt(48))
-            Detail.CreateHeatArea(Folie_mehrteilig, Alu_Material, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(Folie_mehrteilig, Alu_Material, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Superfein, False)
             Daemmung_einfuegen(Detail, Punkt(42), Punkt(46), Punkt(48), Punkt(47))
 
             Dim PUR_material As New Poly2()
@@ -407,7 +407,7 @@ Partial Public Class Form_Waermebruecke_bauen
             PUR_material.AddPoint(Punkt(53))
             PUR_material.AddPoint(Punkt(54))
             ' This is the only area created with True as the third argument.
-            Detail.CreateHeatArea(PUR_material, XPS_300Schlitz, True, Brivelin.PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(PUR_material, XPS_300Schlitz, True, Brivelin.PlugIns.PsiTherm.eMeshDensity.Superfein, False)
 
             ' The vertex order 55, 56, 58, 57 walks round the outline. Listing 57 before 58 would
             ' give a self-crossing quadrilateral.
@@ -416,7 +416,7 @@ Partial Public Class Form_Waermebruecke_bauen
             XPS300_material_BSP.AddPoint(Punkt(56))
             XPS300_material_BSP.AddPoint(Punkt(58))
             XPS300_material_BSP.AddPoint(Punkt(57))
-            Detail.CreateHeatArea(XPS300_material_BSP, XPS_300, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(XPS300_material_BSP, XPS_300, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
 
             ' The order 46, 55, 57, 45 likewise walks the boundary, so the edges do not cross.
             Dim EPSVerguss_4 As New Poly2()
@@ -424,7 +424,7 @@ Partial Public Class Form_Waermebruecke_bauen
             EPSVerguss_4.AddPoint(Punkt(55))
             EPSVerguss_4.AddPoint(Punkt(57))
             EPSVerguss_4.AddPoint(Punkt(45))
-            Detail.CreateHeatArea(EPSVerguss_4, Metallschraube, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(EPSVerguss_4, Metallschraube, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
 
 
             ' ## Außen ##
@@ -433,14 +433,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Dampfsperre_außen.AddPoint(Punkt(81))
             Dampfsperre_außen.AddPoint(Punkt(82))
             Dampfsperre_außen.AddPoint(Punkt(83))
-            Detail.CreateHeatArea(Dampfsperre_außen, MDF3000, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Dampfsperre_außen, MDF3000, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Fein, False)
 
             Dim Dampfsperre_oben As New Poly2()
             Dampfsperre_oben.AddPoint(Punkt(90))
             Dampfsperre_oben.AddPoint(Punkt(91))
             Dampfsperre_oben.AddPoint(Punkt(92))
             Dampfsperre_oben.AddPoint(Punkt(93))
-            Detail.CreateHeatArea(Dampfsperre_oben, XPS_300Keil, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.tenuous, False)
+            Detail.CreateHeatArea(Dampfsperre_oben, XPS_300Keil, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Fein, False)
 
             Dim XPS300_material_KB_außen As New Poly2()
             XPS300_material_KB_außen.AddPoint(Punkt(80))
@@ -448,7 +448,7 @@ Partial Public Class Form_Waermebruecke_bauen
             XPS300_material_KB_außen.AddPoint(Punkt(44))
             XPS300_material_KB_außen.AddPoint(Punkt(42))
             XPS300_material_KB_außen.AddPoint(Punkt(31))
-            Detail.CreateHeatArea(XPS300_material_KB_außen, unsichtbar4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(XPS300_material_KB_außen, unsichtbar4, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
             Daemmung_einfuegen(Detail, Punkt(81), Punkt(44), Punkt(80), Punkt(43))
 
             Dim Multiplex As New Poly2()
@@ -456,7 +456,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Multiplex.AddPoint(Punkt(131))
             Multiplex.AddPoint(Punkt(132))
             Multiplex.AddPoint(Punkt(133))
-            Detail.CreateHeatArea(Multiplex, EPS_Verguss, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Multiplex, EPS_Verguss, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
 
             ' ## Innen ##
             Dim Fenster As New Poly2()
@@ -464,21 +464,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Fenster.AddPoint(Punkt(71))
             Fenster.AddPoint(Punkt(72))
             Fenster.AddPoint(Punkt(73))
-            Detail.CreateHeatArea(Fenster, Folie, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Fenster, Folie, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
 
             Dim Fenster_innen_links As New Poly2()
             Fenster_innen_links.AddPoint(Punkt(150))
             Fenster_innen_links.AddPoint(Punkt(151))
             Fenster_innen_links.AddPoint(Punkt(152))
             Fenster_innen_links.AddPoint(Punkt(153))
-            Detail.CreateHeatArea(Fenster_innen_links, Folie, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Fenster_innen_links, Folie, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
 
             Dim Fenster_innen_rechts As New Poly2()
             Fenster_innen_rechts.AddPoint(Punkt(160))
             Fenster_innen_rechts.AddPoint(Punkt(161))
             Fenster_innen_rechts.AddPoint(Punkt(162))
             Fenster_innen_rechts.AddPoint(Punkt(163))
-            Detail.CreateHeatArea(Fenster_innen_rechts, MDF3000, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(Fenster_innen_rechts, MDF3000, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Superfein, False)
 
             ' The bottom edge from 160 to 171 is exactly D6 wide, so this area fills the D6 strip
             ' left open between the D5 and D7 bands.
@@ -487,7 +487,7 @@ Partial Public Class Form_Waermebruecke_bauen
             airgap.AddPoint(Punkt(50))
             airgap.AddPoint(Punkt(171))
             airgap.AddPoint(Punkt(160))
-            Detail.CreateHeatArea(airgap, PUR, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.veryTenuous, False)
+            Detail.CreateHeatArea(airgap, PUR, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Superfein, False)
             Daemmung_einfuegen(Detail, Punkt(160), Punkt(48), Punkt(171), Punkt(50))
 
             Dim Daemmung_außen_unten As New Poly2()
@@ -495,22 +495,22 @@ Partial Public Class Form_Waermebruecke_bauen
             Daemmung_außen_unten.AddPoint(Punkt(171))
             Daemmung_außen_unten.AddPoint(Punkt(172))
             Daemmung_außen_unten.AddPoint(Punkt(173))
-            Detail.CreateHeatArea(Daemmung_außen_unten, EPS_Verguss, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.gross, False)
+            Detail.CreateHeatArea(Daemmung_außen_unten, EPS_Verguss, False, Brivelin.PlugIns.PsiTherm.eMeshDensity.Grob, False)
             ' Both heated boundaries start at Punkt(51), so they meet at that point.
             Dim Beheizt As New Poly2()
             Beheizt.AddPoint(Punkt(51))
             Beheizt.AddPoint(Punkt(170))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, Beheizt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.BeheizteWaermebrueckenpunkteBehandeln, Beheizt, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
 
             Dim Beheizt2 As New Poly2()
             Beheizt2.AddPoint(Punkt(51))
             Beheizt2.AddPoint(Punkt(47))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.outside, Beheizt2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.BeheizteWaermebrueckenpunkteBehandeln, Beheizt2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
             Dim Temperaturverlauf_X As New Poly2()
             Temperaturverlauf_X.AddPoint(Punkt(58))
             Temperaturverlauf_X.AddPoint(Punkt(56))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, Temperaturverlauf_X, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.InnereTemperaturKonvErmittelnXWert, Temperaturverlauf_X, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
 
             ' This is a polyline: up the y-axis from Punkt(58) to the origin, then along the top
             ' edge to Wellenhoehe.
@@ -518,7 +518,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Temperaturverlauf_X2.AddPoint(Punkt(58))
             Temperaturverlauf_X2.AddPoint(Punkt(1))
             Temperaturverlauf_X2.AddPoint(Punkt(3))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, Temperaturverlauf_X2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.InnereTemperaturKonvErmittelnXWert, Temperaturverlauf_X2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' This boundary reuses the RB_Innen_2 settings, so it always carries the same colour,
             ' text and values as Temperaturverlauf_X2.
@@ -526,7 +526,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Temperaturverlauf_Kate.AddPoint(Punkt(23))
             Temperaturverlauf_Kate.AddPoint(Punkt(152))
             Temperaturverlauf_Kate.AddPoint(Punkt(151))
-            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.inside, Temperaturverlauf_Kate, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            Detail.CreateHeatBoundary(Brivelin.PlugIns.PsiTherm.BoundaryType.InnereTemperaturKonvErmittelnXWert, Temperaturverlauf_Kate, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
 
             Dim U_Wert_section_1_von As Vector2 = Punkt(200)
@@ -542,9 +542,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' Any value other than 0, 1 or 2 leaves CalculationType as the view was created
                 ' and also skips the dimension chains.
                 Case 0, 1
-                    Detail.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.psiValue
+                    Detail.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.Temperaturfeldberechnung
                 Case 2
-                    Detail.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.fRSI
+                    Detail.CalculationType = Brivelin.PlugIns.PsiTherm.eCalculationType.Psi_Wert_Berechnung_ISO_10211
             End Select
 
             ' ##### Masskette #####

@@ -78,10 +78,10 @@ Partial Public Class Form_Waermebruecke_bauen
         'Rahmen
         Dim Rahmen As Geo2D.Poly2 : Rahmen = New Geo2D.Poly2()
         Rahmen.AddPoint(Punkt(5)) : Rahmen.AddPoint(Punkt(6)) : Rahmen.AddPoint(Punkt(9)) : Rahmen.AddPoint(Punkt(3))
-        PsiThermView.CreateHeatArea(Rahmen, Material_Putz, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(Rahmen, Material_Putz, False, eMeshDensity.Normal, False)
         Dim M_innen_Dämmung As Geo2D.Poly2 : M_innen_Dämmung = New Geo2D.Poly2()
         M_innen_Dämmung.AddPoint(Punkt(1)) : M_innen_Dämmung.AddPoint(Punkt(2)) : M_innen_Dämmung.AddPoint(Punkt(8)) : M_innen_Dämmung.AddPoint(Punkt(5))
-        PsiThermView.CreateHeatArea(M_innen_Dämmung, Material_Mauerwerk_c, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(M_innen_Dämmung, Material_Mauerwerk_c, False, eMeshDensity.Coarse, False)
         Daemmung_einfuegen(PsiThermView, Punkt(1), Punkt(2), Punkt(5))
         Dim M_INNEN_DÄMMUNG_1 As Geo2D.Poly2
         M_INNEN_DÄMMUNG_1 = New Geo2D.Poly2()
@@ -89,7 +89,7 @@ Partial Public Class Form_Waermebruecke_bauen
         M_INNEN_DÄMMUNG_1.AddPoint(Punkt(8))
         M_INNEN_DÄMMUNG_1.AddPoint(Punkt(4))
         M_INNEN_DÄMMUNG_1.AddPoint(Punkt(9))
-        PsiThermView.CreateHeatArea(M_INNEN_DÄMMUNG_1, Material_Beton_b, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(M_INNEN_DÄMMUNG_1, Material_Beton_b, False, eMeshDensity.Normal, False)
         Daemmung_einfuegen(PsiThermView, Punkt(8), Punkt(4), Punkt(10))
         Daemmung_einfuegen(PsiThermView, Punkt(7), Punkt(10), Punkt(9))
         'Geometrie RahmenUndSteher zeichnen
@@ -99,14 +99,14 @@ Partial Public Class Form_Waermebruecke_bauen
         rUndS_unten.AddPoint(Punkt(21))
         rUndS_unten.AddPoint(Punkt(22))
         rUndS_unten.AddPoint(Punkt(23))
-        PsiThermView.CreateHeatArea(rUndS_unten, Material_Gipskarton, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(rUndS_unten, Material_Gipskarton, False, eMeshDensity.Fine, False)
         Dim rUndS_links As Geo2D.Poly2
         rUndS_links = New Geo2D.Poly2()
         rUndS_links.AddPoint(Punkt(30))
         rUndS_links.AddPoint(Punkt(31))
         rUndS_links.AddPoint(Punkt(32))
         rUndS_links.AddPoint(Punkt(33))
-        PsiThermView.CreateHeatArea(rUndS_links, RahmenUndSteherMaterial, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(rUndS_links, RahmenUndSteherMaterial, False, eMeshDensity.Coarse, False)
 
         Dim rUndS_rechts As Geo2D.Poly2
         rUndS_rechts = New Geo2D.Poly2()
@@ -118,7 +118,7 @@ Partial Public Class Form_Waermebruecke_bauen
         rUndS_rechts.AddPoint(Punkt(46))
         rUndS_rechts.AddPoint(Punkt(47))
         rUndS_rechts.AddPoint(Punkt(48))
-        PsiThermView.CreateHeatArea(rUndS_rechts, Material_Luft_d, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(rUndS_rechts, Material_Luft_d, False, eMeshDensity.Fine, False)
         daemmung_einfuegen(PsiThermView, Punkt(42), Punkt(46), Punkt(48), Punkt(47))
 
 
@@ -130,14 +130,14 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_aussen1.AddPoint(Punkt(53))
         RB_aussen1.AddPoint(Punkt(54))
         ' This is the only heat area created with True as its third argument.
-        PsiThermView.CreateHeatArea(RB_aussen1, Material_Mauerwerk_SK, True, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(RB_aussen1, Material_Mauerwerk_SK, True, eMeshDensity.Fine, False)
         Dim RB_innen1 As Geo2D.Poly2
         RB_innen1 = New Geo2D.Poly2()
         RB_innen1.AddPoint(Punkt(55))
         RB_innen1.AddPoint(Punkt(56))
         RB_innen1.AddPoint(Punkt(58))
         RB_innen1.AddPoint(Punkt(57))
-        PsiThermView.CreateHeatArea(RB_innen1, Material_Luft_3, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(RB_innen1, Material_Luft_3, False, eMeshDensity.Coarse, False)
 
         Dim Anschluss_Versprung As Geo2D.Poly2
         Anschluss_Versprung = New Geo2D.Poly2()
@@ -145,7 +145,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Anschluss_Versprung.AddPoint(Punkt(55))
         Anschluss_Versprung.AddPoint(Punkt(57))
         Anschluss_Versprung.AddPoint(Punkt(45))
-        PsiThermView.CreateHeatArea(Anschluss_Versprung, Material_Luft_a, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(Anschluss_Versprung, Material_Luft_a, False, eMeshDensity.Coarse, False)
 
 
         'Rähmchen innen (Kante Putz);
@@ -159,7 +159,7 @@ Partial Public Class Form_Waermebruecke_bauen
         M_INNEN_Rand_KantePutz.AddPoint(Punkt(86))
         M_INNEN_Rand_KantePutz.AddPoint(Punkt(87))
         M_INNEN_Rand_KantePutz.AddPoint(Punkt(83))
-        PsiThermView.CreateHeatArea(M_INNEN_Rand_KantePutz, Material_Beton, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(M_INNEN_Rand_KantePutz, Material_Beton, False, eMeshDensity.Fine, False)
         'Außen-Rähmchen-Putz
         Dim WDVS_Relief1 As Geo2D.Poly2
         WDVS_Relief1 = New Geo2D.Poly2()
@@ -167,7 +167,7 @@ Partial Public Class Form_Waermebruecke_bauen
         WDVS_Relief1.AddPoint(Punkt(87))
         WDVS_Relief1.AddPoint(Punkt(93))
         WDVS_Relief1.AddPoint(Punkt(90))
-        PsiThermView.CreateHeatArea(WDVS_Relief1, Material_RB_innen, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(WDVS_Relief1, Material_RB_innen, False, eMeshDensity.Normal, False)
         DAEMMUNG_EINFUEGEN(PsiThermView, Punkt(86), Punkt(87), Punkt(90))
 
 
@@ -177,7 +177,7 @@ Partial Public Class Form_Waermebruecke_bauen
         AUHEN_RB_KANTE_Putz.AddPoint(Punkt(91))
         AUHEN_RB_KANTE_Putz.AddPoint(Punkt(92))
         AUHEN_RB_KANTE_Putz.AddPoint(Punkt(93))
-        PsiThermView.CreateHeatArea(AUHEN_RB_KANTE_Putz, Material_RB_aussen, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(AUHEN_RB_KANTE_Putz, Material_RB_aussen, False, eMeshDensity.Fine, False)
 
 
         Dim Anschluss_DaemmeWohnungstrennende_Wand As Geo2D.Poly2
@@ -188,7 +188,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Anschluss_DaemmeWohnungstrennende_Wand.AddPoint(Punkt(42))
         Anschluss_DaemmeWohnungstrennende_Wand.AddPoint(Punkt(31))
 
-        PsiThermView.CreateHeatArea(Anschluss_DaemmeWohnungstrennende_Wand, Material_RB_innen, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(Anschluss_DaemmeWohnungstrennende_Wand, Material_RB_innen, False, eMeshDensity.Normal, False)
 
         Daemmung_einfuegen(PsiThermView, Punkt(81), Punkt(44), Punkt(32), Punkt(43))
 
@@ -198,14 +198,14 @@ Partial Public Class Form_Waermebruecke_bauen
         WT_W_Relief1.AddPoint(Punkt(111))
         WT_W_Relief1.AddPoint(Punkt(112))
         WT_W_Relief1.AddPoint(Punkt(113))
-        PsiThermView.CreateHeatArea(WT_W_Relief1, Material_RB_innen, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(WT_W_Relief1, Material_RB_innen, False, eMeshDensity.Normal, False)
         daemmung_einfuegen(PsiThermView, Punkt(111), Punkt(112), Punkt(110), Punkt(113))
         WT_W_Relief2 = New Geo2D.Poly2()
         WT_W_Relief2.AddPoint(Punkt(115))
         WT_W_Relief2.AddPoint(Punkt(116))
         WT_W_Relief2.AddPoint(Punkt(117))
         WT_W_Relief2.AddPoint(Punkt(118))
-        PsiThermView.CreateHeatArea(WT_W_Relief2, Material_RB_innen, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(WT_W_Relief2, Material_RB_innen, False, eMeshDensity.Normal, False)
         daemmung_einfuegen(PsiThermView, Punkt(116), Punkt(117), Punkt(115), Punkt(118))
 
         'Bereich oberer RB_unten
@@ -215,14 +215,14 @@ Partial Public Class Form_Waermebruecke_bauen
         Bereich_oberer_RB.AddPoint(Punkt(121))
         Bereich_oberer_RB.AddPoint(Punkt(122))
         Bereich_oberer_RB.AddPoint(Punkt(123))
-        PsiThermView.CreateHeatArea(Bereich_oberer_RB, Material_Beton, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(Bereich_oberer_RB, Material_Beton, False, eMeshDensity.Normal, False)
 
         WT_W_Relief3 = New Geo2D.Poly2()
         WT_W_Relief3.AddPoint(Punkt(125))
         WT_W_Relief3.AddPoint(Punkt(126))
         WT_W_Relief3.AddPoint(Punkt(127))
         WT_W_Relief3.AddPoint(Punkt(128))
-        PsiThermView.CreateHeatArea(WT_W_Relief3, Material_Beton, False, eMeshDensity.middle, False)
+        PsiThermView.CreateHeatArea(WT_W_Relief3, Material_Beton, False, eMeshDensity.Normal, False)
 
         'WDVS Relief 3 einfügen
         Dim WT_W_Relief4 As Geo2D.Poly2
@@ -231,7 +231,7 @@ Partial Public Class Form_Waermebruecke_bauen
         WT_W_Relief4.AddPoint(Punkt(131))
         WT_W_Relief4.AddPoint(Punkt(132))
         WT_W_Relief4.AddPoint(Punkt(133))
-        PsiThermView.CreateHeatArea(WT_W_Relief4, Material_Daemmung, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(WT_W_Relief4, Material_Daemmung, False, eMeshDensity.Coarse, False)
         Dim RB_Aussen_Relief1, RB_Aussen_Relief2 As Geo2D.Poly2
 
         'RB_Aussen_Relief1
@@ -240,14 +240,14 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Aussen_Relief1.AddPoint(Punkt(71))
         RB_Aussen_Relief1.AddPoint(Punkt(72))
         RB_Aussen_Relief1.AddPoint(Punkt(73))
-        PsiThermView.CreateHeatArea(RB_Aussen_Relief1, Material_Holzstift, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(RB_Aussen_Relief1, Material_Holzstift, False, eMeshDensity.Coarse, False)
         'RB_Aussen_Relief2
         RB_Aussen_Relief2 = New Geo2D.Poly2()
         RB_Aussen_Relief2.AddPoint(Punkt(150))
         RB_Aussen_Relief2.AddPoint(Punkt(151))
         RB_Aussen_Relief2.AddPoint(Punkt(152))
         RB_Aussen_Relief2.AddPoint(Punkt(153))
-        PsiThermView.CreateHeatArea(RB_Aussen_Relief2, Material_Holzstift, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(RB_Aussen_Relief2, Material_Holzstift, False, eMeshDensity.Coarse, False)
         Dim RB_Alu As Geo2D.Poly2
 
         'RB_Alu
@@ -256,7 +256,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Alu.AddPoint(Punkt(161))
         RB_Alu.AddPoint(Punkt(162))
         RB_Alu.AddPoint(Punkt(163))
-        PsiThermView.CreateHeatArea(RB_Alu, Material_Beton, False, eMeshDensity.tenuous, False)
+        PsiThermView.CreateHeatArea(RB_Alu, Material_Beton, False, eMeshDensity.Fine, False)
 
         'RB_Alu_Relief1
         Dim RB_Alu_Relief1 As Geo2D.Poly2
@@ -265,7 +265,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Alu_Relief1.AddPoint(Punkt(171))
         RB_Alu_Relief1.AddPoint(Punkt(172))
         RB_Alu_Relief1.AddPoint(Punkt(173))
-        PsiThermView.CreateHeatArea(RB_Alu_Relief1, Material_Daemmung, False, eMeshDensity.gross, False)
+        PsiThermView.CreateHeatArea(RB_Alu_Relief1, Material_Daemmung, False, eMeshDensity.Coarse, False)
         'RB_Aussen_Teil_1
         Dim WT_W_Relief5 As Geo2D.Poly2
         WT_W_Relief5 = New Geo2D.Poly2()
@@ -274,7 +274,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Both exterior boundary segments start at Punkt(51), so moving that point changes both at
         ' once.
         PsiThermView.CreateHeatBoundary( _
-            BoundaryType.outside, _
+            BoundaryType.Typ_Anschluss, _
             WT_W_Relief5, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
         'RB_Aussen_Teil_2
 
@@ -283,7 +283,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Alu_Fenster1.AddPoint(Punkt(51))
         RB_Alu_Fenster1.AddPoint(Punkt(47))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.outside, _
+                BoundaryType.Typ_Anschluss, _
                 RB_Alu_Fenster1, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
 
         'RB innen
@@ -294,7 +294,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Innen_1.AddPoint(Punkt(58))
         RB_Innen_1.AddPoint(Punkt(56))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.earth, _
+                BoundaryType.Typ_Boden, _
                 RB_Innen_1, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
         'RB_Innen_1_Teil_2
         RB_Innen_2 = New Geo2D.Poly2()
@@ -302,7 +302,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Innen_2.AddPoint(Punkt(1))
         RB_Innen_2.AddPoint(Punkt(3))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.earth, _
+                BoundaryType.Typ_Boden, _
                 RB_Innen_2, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
         Dim RB_Innen_3 As Geo2D.Poly2
 
@@ -312,7 +312,7 @@ Partial Public Class Form_Waermebruecke_bauen
         RB_Innen_3.AddPoint(Punkt(152))
         RB_Innen_3.AddPoint(Punkt(151))
         PsiThermView.CreateHeatBoundary( _
-                BoundaryType.earth, _
+                BoundaryType.Typ_Boden, _
                 RB_Innen_3, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
         Dim U1, U2 As Vector2
@@ -330,9 +330,9 @@ Partial Public Class Form_Waermebruecke_bauen
         ' view's default calculation type unchanged.
         Select Case Calculation_Type
             Case 0 To 1
-                PsiThermView.CalculationType = eCalculationType.psiValue
+                PsiThermView.CalculationType = eCalculationType.Psi_2D
             Case 2
-                PsiThermView.CalculationType = eCalculationType.fRSI
+                PsiThermView.CalculationType = eCalculationType.Psi_3D
         End Select
         ' The dimension chains are added only for the 2D types 0 and 1. With type 2 they are
         ' skipped.

@@ -56,28 +56,28 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_1.AddPoint(Punkt(11))
             Flaeche_1.AddPoint(Punkt(12))
             Flaeche_1.AddPoint(Punkt(13))
-            psiObj.CreateHeatArea(Flaeche_1, Material1, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_1, Material1, False, eMeshDensity.enmVeryRough, False)
             ' Farbfläche 2 Mauerwerk links unten
             Dim Flaeche_2 As New Poly2
             Flaeche_2.AddPoint(Punkt(20))
             Flaeche_2.AddPoint(Punkt(21))
             Flaeche_2.AddPoint(Punkt(22))
             Flaeche_2.AddPoint(Punkt(23))
-            psiObj.CreateHeatArea(Flaeche_2, Material2, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(Flaeche_2, Material2, False, eMeshDensity.enmStandard, False)
             ' Farbfläche 3 Putz außen links Mitte
             Dim Flaeche_3 As New Poly2
             Flaeche_3.AddPoint(Punkt(40))
             Flaeche_3.AddPoint(Punkt(41))
             Flaeche_3.AddPoint(Punkt(42))
             Flaeche_3.AddPoint(Punkt(43))
-            psiObj.CreateHeatArea(Flaeche_3, Material3, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_3, Material3, False, eMeshDensity.enmVeryRough, False)
             ' Farbfläche 4 Fugenmörtel
             Dim Flaeche_4 As New Poly2
             Flaeche_4.AddPoint(Punkt(50))
             Flaeche_4.AddPoint(Punkt(51))
             Flaeche_4.AddPoint(Punkt(52))
             Flaeche_4.AddPoint(Punkt(53))
-            psiObj.CreateHeatArea(Flaeche_4, huell3_unsichtbar, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_4, huell3_unsichtbar, False, eMeshDensity.enmRough, False)
             ' The fill helper gets corners 1, 2 and 4 of this area in that order. Areas 6 and 8
             ' pass corners 1, 4 and 2 instead, so keep each call's order as it stands.
             Daemmung_einfuegen(psiObj, Punkt(50), Punkt(51), Punkt(53))
@@ -87,14 +87,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_5.AddPoint(Punkt(61))
             Flaeche_5.AddPoint(Punkt(62))
             Flaeche_5.AddPoint(Punkt(63))
-            psiObj.CreateHeatArea(Flaeche_5, huell2_unsichtbar, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_5, huell2_unsichtbar, False, eMeshDensity.enmRough, False)
             ' Farbfläche 6 Mauerwerk rechts
             Dim Flaeche_6 As New Poly2
             Flaeche_6.AddPoint(Punkt(70))
             Flaeche_6.AddPoint(Punkt(71))
             Flaeche_6.AddPoint(Punkt(72))
             Flaeche_6.AddPoint(Punkt(73))
-            psiObj.CreateHeatArea(Flaeche_6, Material6, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(Flaeche_6, Material6, False, eMeshDensity.enmStandard, False)
             Daemmung_einfuegen(psiObj, Punkt(70), Punkt(73), Punkt(71))
             ' Farbfläche 7 Mörtel
             Dim Flaeche_7 As New Poly2
@@ -102,14 +102,14 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_7.AddPoint(Punkt(81))
             Flaeche_7.AddPoint(Punkt(82))
             Flaeche_7.AddPoint(Punkt(83))
-            psiObj.CreateHeatArea(Flaeche_7, huell2_unsichtbar, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_7, huell2_unsichtbar, False, eMeshDensity.enmRough, False)
             ' Farbfläche 8 Mauerwerk rechts
             Dim Flaeche_8 As New Poly2
             Flaeche_8.AddPoint(Punkt(90))
             Flaeche_8.AddPoint(Punkt(91))
             Flaeche_8.AddPoint(Punkt(92))
             Flaeche_8.AddPoint(Punkt(93))
-            psiObj.CreateHeatArea(Flaeche_8, Material6, False, eMeshDensity.middle, False)
+            psiObj.CreateHeatArea(Flaeche_8, Material6, False, eMeshDensity.enmStandard, False)
             Daemmung_einfuegen(psiObj, Punkt(90), Punkt(93), Punkt(91))
             ' Farbfläche 9 Holzzarge
             Dim Flaeche_9 As New Poly2
@@ -117,21 +117,21 @@ Partial Public Class Form_Waermebruecke_bauen
             Flaeche_9.AddPoint(Punkt(101))
             Flaeche_9.AddPoint(Punkt(102))
             Flaeche_9.AddPoint(Punkt(103))
-            psiObj.CreateHeatArea(Flaeche_9, Material5, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_9, Material5, False, eMeshDensity.enmVeryRough, False)
             ' Farbfläche 10 Leibung
             Dim Flaeche_10 As New Poly2
             Flaeche_10.AddPoint(Punkt(110))
             Flaeche_10.AddPoint(Punkt(111))
             Flaeche_10.AddPoint(Punkt(112))
             Flaeche_10.AddPoint(Punkt(113))
-            psiObj.CreateHeatArea(Flaeche_10, Material4, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_10, Material4, False, eMeshDensity.enmVeryRough, False)
             ' Farbfläche 11 Mörtel
             Dim Flaeche_11 As New Poly2
             Flaeche_11.AddPoint(Punkt(120))
             Flaeche_11.AddPoint(Punkt(121))
             Flaeche_11.AddPoint(Punkt(122))
             Flaeche_11.AddPoint(Punkt(123))
-            psiObj.CreateHeatArea(Flaeche_11, huell2_unsichtbar, False, eMeshDensity.gross, False)
+            psiObj.CreateHeatArea(Flaeche_11, huell2_unsichtbar, False, eMeshDensity.enmVeryRough, False)
 
             ' *** Zweite Stufe ***'
             ' Rb_1 Außen links unten
@@ -141,22 +141,22 @@ Partial Public Class Form_Waermebruecke_bauen
             ' segments.
             RB_1.AddPoint(Punkt(42))
             RB_1.AddPoint(Punkt(123))
-            psiObj.CreateHeatBoundary(BoundaryType.adiabat, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Adiabatic, RB_1, RB_Aussen_1_Farbe, RB_Aussen_1_Text, RB_Aussen_1_Psi_Temp, RB_Aussen_1_Psi_Rs, RB_Aussen_1_f_Temp, RB_Aussen_1_f_Rs)
             ' Rb_2 Außen links Mitte/oben
             Dim RB_2 As New Poly2
             RB_2.AddPoint(Punkt(123))
             RB_2.AddPoint(Punkt(90))
-            psiObj.CreateHeatBoundary(BoundaryType.adiabat, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Adiabatic, RB_2, RB_Aussen_2_Farbe, RB_Aussen_2_Text, RB_Aussen_2_Psi_Temp, RB_Aussen_2_Psi_Rs, RB_Aussen_2_f_Temp, RB_Aussen_2_f_Rs)
             ' Rb_3 Innen links unten
             Dim RB_3 As New Poly2
             RB_3.AddPoint(Punkt(111))
             RB_3.AddPoint(Punkt(10))
-            psiObj.CreateHeatBoundary(BoundaryType.inside, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Inner, RB_3, RB_Innen_1_Farbe, RB_Innen_1_Text, RB_Innen_1_Psi_Temp, RB_Innen_1_Psi_Rs, RB_Innen_1_f_Temp, RB_Innen_1_f_Rs)
             ' Rb_4 Innen links Mitte/ oben
             Dim RB_4 As New Poly2
             RB_4.AddPoint(Punkt(10))
             RB_4.AddPoint(Punkt(11))
-            psiObj.CreateHeatBoundary(BoundaryType.inside, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
+            psiObj.CreateHeatBoundary(BoundaryType.Inner, RB_4, RB_Innen_2_Farbe, RB_Innen_2_Text, RB_Innen_2_Psi_Temp, RB_Innen_2_Psi_Rs, RB_Innen_2_f_Temp, RB_Innen_2_f_Rs)
 
             ' U-Wert-Schnitte einfügen
             Dim P1 As Vector2
@@ -177,9 +177,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 ' radiation calculation. Any other value leaves CalculationType as the view
                 ' created it. Dimension chains below are added only for variants 0 and 1.
                 Case 0, 1
-                    psiObj.CalculationType = eCalculationType.psiValue
+                    psiObj.CalculationType = eCalculationType.LinearTemp
                 Case 2
-                    psiObj.CalculationType = eCalculationType.fRSI
+                    psiObj.CalculationType = eCalculationType.RadiationTemp
             End Select
             ' Maßketten je nach ausgewählter Berechnung einfügen
             If Berechnungsvariante = 0 Or Berechnungsvariante = 1 Then

@@ -64,6 +64,15 @@ namespace DevComponents.AdvTree
             }
         }
 
+        /// <summary>Raised when another node becomes the selected one.</summary>
+        public event System.EventHandler SelectedIndexChanged;
+
+        protected override void OnAfterSelect(TreeViewEventArgs e)
+        {
+            base.OnAfterSelect(e);
+            SelectedIndexChanged?.Invoke(this, System.EventArgs.Empty);
+        }
+
         public void BeginInit() { BeginUpdate(); }
 
         public void EndInit() { EndUpdate(); }

@@ -322,16 +322,19 @@ int LlEnumGetEntryA(int h, int pos, char *name, int nsize, char *cont, int csize
 }
 
 /* ---- options ---- */
+/* Options set with job handle -1 are the engine's global options, kept apart from the jobs' own. */
+static job globaloptions;
+static job *optionjob(int h) { return h == -1 ? &globaloptions : getjob(h); }
 static int setint(int h, int which, int index, int value)
 {
-    job *j = getjob(h);
+    job *j = optionjob(h);
     if (!j) return ERR_BAD_HANDLE;
     list_setkey(which ? &j->printoptions : &j->options, index, NULL, value);
     return 0;
 }
 static int getint(int h, int which, int index)
 {
-    job *j = getjob(h);
+    job *j = optionjob(h);
     entry *e;
     if (!j) return ERR_BAD_HANDLE;
     e = list_findkey(which ? &j->printoptions : &j->options, index);
@@ -340,14 +343,14 @@ static int getint(int h, int which, int index)
 static list *stringoptions(job *j, int which) { return which == 0 ? &j->optionstrings : which == 1 ? &j->printoptionstrings : &j->designeroptionstrings; }
 static int setstr(int h, int which, int index, const char *value)
 {
-    job *j = getjob(h);
+    job *j = optionjob(h);
     if (!j) return ERR_BAD_HANDLE;
     list_setkey(stringoptions(j, which), index, value ? value : "", 0);
     return 0;
 }
 static int getstr(int h, int which, int index, char *buf, int size)
 {
-    job *j = getjob(h);
+    job *j = optionjob(h);
     entry *e;
     if (!j) return ERR_BAD_HANDLE;
     e = list_findkey(stringoptions(j, which), index);

@@ -143,6 +143,21 @@ namespace Torvolio.Tests
             return answered;
         }
 
+        /// <summary>Runs an action while a user answers each file dialog that comes up by typing the given path as
+        /// its file name and opening it; returns the texts of the dialogs answered.</summary>
+        public static List<string> ChoosingFile(string path, Action action)
+        {
+            return Answering(form =>
+            {
+                Button open = AllControls(form).OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "Open");
+                ComboBox name = AllControls(form).OfType<ComboBox>().FirstOrDefault(c => c.DropDownStyle == ComboBoxStyle.DropDown);
+                if (open == null || name == null)
+                    return null;
+                name.Text = path;
+                return open;
+            }, action);
+        }
+
         /// <summary>Feeds a point to the active document's current tool as the view does, through the tool's own
         /// input; returns the tool's result.</summary>
         public static Tool.Result Point(double x, double y, double z = 0)
