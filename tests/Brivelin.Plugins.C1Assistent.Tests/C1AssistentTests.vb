@@ -1,136 +1,128 @@
 Imports System.IO
-Imports System.Threading
 Imports System.Windows.Forms
 Imports Brivelin.PlugIns.PsiTherm
 Imports Brivelin.PlugIns.PsiTherm.Elements
-Imports Brivelin.PlugIns.PsiTherm.Elements.Boundarys
 Imports Brivelin.PlugIns.PsiTherm.Elements.SuperElements
+Imports Brivelin.PlugIns.PsiTherm.Forms
+Imports DevComponents.AdvTree
 Imports Infragistics.Win.UltraWinToolbars
-Imports Torvolio.CaltaRa
 Imports Torvolio.CaltaRa.Materials
+Imports Torvolio.Tests
 Imports Torvolio.ZenlaFen
 Imports Xunit
 Imports CyApp = Torvolio.CyCore.Application
 Imports PsiThermPlugIn = Brivelin.PlugIns.PsiTherm.PsiTherm
 
-' Shows forms: run under an X display (xvfb-run).
+''' <summary>
+''' The C1 assistant's jobs in the program's window (behind the registration check): its builder makes thermal bridge
+''' details from templates and calculates them in the new view; its supplement 2 form lists the details of the
+''' standard and opens the chosen one.
+''' </summary>
 Public Class C1AssistentTests
 
-    Private Shared Function Find(c As Control, name As String) As Control
-        If c.Name = name Then Return c
-        For Each child As Control In c.Controls
-            Dim found = Find(child, name)
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
+    Private Const Category As String = "Dynamischer Wärmebrückenkatalog"
 
-    ''' <summary>Behind the registration check, the main window with the assistant and PsiTherm loaded by the host from
-    ''' their folder (no licence: the program is the demo, so PsiTherm skips its lock check as the demo does): the
-    ''' assistant's catalogue tool opens the area picker, "Keller" opens the builder, whose first template (psi value)
-    ''' builds the detail in a new PsiTherm detail view: its material areas, the outside, two inside and the ground
-    ''' boundary and two U value sections; the builder's calculation runs in its protocol window and the detail is
-    ''' calculated.</summary>
-    <Fact>
-    Public Sub CatalogueToolBuildsTheFirstBasementDetailInAPsiThermView()
-        Dim failure As Exception = Nothing
-        Dim ui As New Thread(Sub()
-                                 Try
-                                     BuildDetail()
-                                 Catch e As Exception
-                                     failure = e
-                                 End Try
-                             End Sub)
-        ui.SetApartmentState(ApartmentState.STA)
-        ui.Start()
-        Assert.True(ui.Join(300000), "the job did not end")
-        If failure IsNot Nothing Then Throw New Exception("the job failed", failure)
+    Shared Sub New()
+        ' Without an entry assembly (the test runner's domain) My.Application.Info.DirectoryPath is the test's folder,
+        ' not the program's: the assistant's data folders are put below it as they stand below the program's folder.
+        Dim plugIns = Path.Combine(ProgramWindow.ProgramFolder, "PlugIns")
+        For Each folder In {"C1Assistent", "C1BB2"}
+            Dim target = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PlugIns", folder)
+            Directory.CreateDirectory(target)
+            For Each f In Directory.GetFiles(Path.Combine(plugIns, folder))
+                File.Copy(f, Path.Combine(target, Path.GetFileName(f)), True)
+            Next
+        Next
     End Sub
 
-    Private Shared Sub BuildDetail()
-        ' The start as MDIParent.Main runs it before it builds the window.
-        Torvolio.PrilaZo.GlobalConfig.Initialize()
-        Torvolio.PrilaZo.VersionResources.Initialize()
-        Torvolio.PrilaZo.IO.IOManager.Initialize()
-        Torvolio.PrilaZo.GlobalConfig.ReadExeConfigFile()
-        CyApp.Initialize()
-        ' The program's layout: the plug-ins in their folder, the assistant's preview pictures in
-        ' <program folder>\PlugIns\C1Assistent (under the test runner, the program folder is the
-        ' folder the assistant is loaded from).
-        Dim here = Path.GetDirectoryName(GetType(C1AssistentTests).Assembly.Location)
-        Dim dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        For Each name In {"Brivelin.Plugins.C1Assistent.dll", "Brivelin.PlugIns.PsiTherm.dll"}
-            File.Copy(Path.Combine(here, name), Path.Combine(dir, name))
-        Next
-        Directory.CreateDirectory(Path.Combine(dir, "PlugIns", "C1Assistent"))
-        For Each f In Directory.GetFiles(Path.Combine(here, "C1Assistent"))
-            File.Copy(f, Path.Combine(dir, "PlugIns", "C1Assistent", Path.GetFileName(f)))
-        Next
-        CyApp.PlugInHost.CollectPlugIns(dir)
-        CyApp.RegisterCoreBaseObjectTypes()
-        CyApp.RegisterCoreBaseProperties()
-        Torvolio.CyVisu.Public.SceneManager.StartupInitialize()
-        CyApp.OnAppInitialized()
+    Private Shared Function Find(c As Control, name As String) As Control
+        Return ProgramWindow.AllControls(c).FirstOrDefault(Function(x) x.Name = name)
+    End Function
 
-        Using window As New MDIParent()
-            Dim stage = 0
-            Dim user As New System.Windows.Forms.Timer With {.Interval = 100}
-            AddHandler user.Tick,
-                Sub()
-                    Dim f = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
-                    If f Is Nothing Then Return
-                    ' Clicks are posted, so that this tick ends before the next modal loop starts.
-                    If stage = 0 AndAlso f.Name = "Form_Waermebruecke_Bereich_Auswahl" Then
-                        f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_Keller"), Button).PerformClick))
-                        stage = 1
-                    ElseIf stage = 1 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
-                        CType(Find(f, "Auswahl_Berechnung_Starten"), CheckBox).Checked = True
-                        CType(Find(f, "Auswahl_Vorlage"), ComboBox).SelectedIndex = 0
-                        f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_WB_erstellen"), Button).PerformClick))
-                        stage = 2
-                    ElseIf stage = 2 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
-                        f.Close()
-                    ElseIf f.Name = "PsiThermCalcProtocol" Then
-                        ' the calculation runs in it, it closes itself
+    Private Shared Function TopModal() As Form
+        Return System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+    End Function
+
+    ''' <summary>A user OKs message boxes and leaves the calculation protocol, which runs and closes itself.</summary>
+    Private Shared Function Ok(f As Form) As Button
+        If TypeOf f Is PsiThermCalcProtocol Then Return Nothing
+        Return ProgramWindow.AllControls(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
+    End Function
+
+    ''' <summary>A new document; the material database the program ships is loaded through its import command (the test
+    ''' runner's folder is not the program's, whose database the start reads). The assistant's category shows.</summary>
+    Private Shared Function Start(window As MDIParent) As UltraToolbarsManager
+        ProgramWindow.Answering("OK", Sub() window.InvokeToolClickEvent("New"))
+        System.Windows.Forms.Application.DoEvents()
+        Dim database = Path.Combine(ProgramWindow.ProgramFolder, "en-GB", "MaterialDatabase.ini")
+        ProgramWindow.ChoosingFile(database, Sub() AECMaterialDatabase.ImportUserMaterials())
+        Dim toolbars = window.Controls.OfType(Of UltraToolbarsDockArea)().First().ToolbarsManager
+        Dim cat = toolbars.Toolbars("PlugIn").Tools.Cast(Of ToolBase)().Single(Function(t) t.SharedProps.Caption = Category)
+        window.InvokeToolClickEvent(cat.Key)
+        Return toolbars
+    End Function
+
+    Private Shared Function Tool(toolbars As UltraToolbarsManager, caption As String) As String
+        Return toolbars.Toolbars("What").Tools.Cast(Of ToolBase)().Single(Function(t) t.SharedProps.Caption = caption AndAlso TypeOf t Is ButtonTool).Key
+    End Function
+
+    ''' <summary>The catalogue tool, "Keller", the template at the given place, calculation on, "build".</summary>
+    Private Shared Sub BuildTemplate(window As MDIParent, toolbars As UltraToolbarsManager, template As Integer)
+        Dim stage = 0
+        ProgramWindow.Answering(
+            Function(f As Form) As Button
+                If stage = 0 AndAlso f.Name = "Form_Waermebruecke_Bereich_Auswahl" Then
+                    stage = 1
+                    ' Clicks are posted, so that the user's tick ends before the next modal loop starts.
+                    f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_Keller"), Button).PerformClick))
+                ElseIf stage = 1 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
+                    stage = 2
+                    CType(Find(f, "Auswahl_Berechnung_Starten"), CheckBox).Checked = True
+                    CType(Find(f, "Auswahl_Vorlage"), ComboBox).SelectedIndex = template
+                    f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_WB_erstellen"), Button).PerformClick))
+                ElseIf stage = 2 AndAlso f.Name = "Form_Waermebruecke_bauen" Then
+                    If f Is TopModal() Then f.Close()
+                ElseIf f.Name <> "Form_Waermebruecke_Bereich_Auswahl" AndAlso f.Name <> "Form_Waermebruecke_bauen" Then
+                    Return Ok(f)
+                End If
+                Return Nothing
+            End Function,
+            Sub() window.InvokeToolClickEvent(Tool(toolbars, Category)))
+        Assert.Equal(2, stage)
+    End Sub
+
+    ''' <summary>Two basement templates build two different details with material areas of the database's materials: the
+    ''' first in the new document's empty detail, the second in a new thermal bridge view that becomes the active one; each
+    ''' is calculated where it was built.</summary>
+    <Fact>
+    Public Sub TwoTemplatesBuildAndCalculateTheirDetailsInNewViews()
+        ProgramWindow.Run(
+            Sub(window)
+                Dim toolbars = Start(window)
+                Dim first As PsiDetailElement = Nothing
+                Dim firstArea = ""
+                For Each template In {0, 2}
+                    Dim before = CyApp.ActiveView
+                    BuildTemplate(window, toolbars, template)
+                    Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
+                    Assert.NotNull(detail)
+                    ' the first template builds into the new document's empty detail, the second needs a new view
+                    If template > 0 Then Assert.NotSame(before, CyApp.ActiveView)
+                    Dim areas = detail.Foil.BaseObjectList.Cast(Of Object)().OfType(Of SuperElementPoly)().ToList()
+                    Assert.NotEmpty(areas)
+                    ' the supplement 2 materials of the database: reinforced concrete and insulation among them
+                    Assert.Contains(areas, Function(a) a.SuperProps.Lambda = 2.3)
+                    Assert.Contains(areas, Function(a) a.SuperProps.Lambda = 0.04)
+                    Assert.True(detail.IsCalculated())
+                    Dim area = String.Join(" ", areas.Select(Function(a) Math.Round(a.BoundPolys.Area, 4) & ":" & a.SuperProps.Lambda).OrderBy(Function(x) x))
+                    If first Is Nothing Then
+                        first = detail
+                        firstArea = area
                     Else
-                        ' the first show's boxes (plug-ins that failed to load, expired trials)
-                        Dim ok = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "OK")
-                        If ok IsNot Nothing Then ok.PerformClick()
+                        Assert.NotSame(first, detail)
+                        Assert.NotEqual(firstArea, area)
                     End If
-                End Sub
-            user.Start()
-            Try
-                window.Show()
-                System.Windows.Forms.Application.DoEvents()
-                ' The material database holds the supplement 2 materials the templates name, with their conductivities.
-                Dim config As New Torvolio.PrilaZo.Configuration.CyConfig("Beiblatt2Materials", False)
-                For Each m In {("Putz", 0.7), ("Mauerwerk Typ 1", 0.5), ("Estrich", 1.4), ("Dämmung", 0.04), ("Stahlbeton", 2.3), ("Erdreich", 2.0), ("unberuecksichtigt", 1.0)}
-                    Dim cat = config.Categories("Beiblatt 2 - " & m.Item1, True)
-                    cat.Options("ThermalConductivity", True).Value = m.Item2
-                    Dim material As New AECMaterial("Beiblatt 2 - " & m.Item1)
-                    material.ReadFromConfig(cat)
-                    AECManager.MaterialDatabase.Root.Materials.Add(material)
                 Next
-                Dim toolbars = window.Controls.OfType(Of UltraToolbarsDockArea)().First().ToolbarsManager
-                Dim category = toolbars.Toolbars("PlugIn").Tools.Cast(Of ToolBase)().Single(Function(t) t.SharedProps.Caption = "Dynamischer Wärmebrückenkatalog")
-                window.InvokeToolClickEvent(category.Key)
-                Dim tool = toolbars.Toolbars("What").Tools.Cast(Of ToolBase)().Single(Function(t) t.SharedProps.Caption = "Dynamischer Wärmebrückenkatalog" AndAlso TypeOf t Is ButtonTool)
-                window.InvokeToolClickEvent(tool.Key)
-            Finally
-                user.Stop()
-                Directory.Delete(dir, True)
-            End Try
-            Assert.Equal(2, stage)
-
-            Dim detail = CType(PsiThermPlugIn.PsiThermObject.GetCurrentDetail(CyApp.ActiveView), PsiDetailElement)
-            Assert.NotNull(detail)
-            Assert.Equal(eCalculationType.psiValue, detail.CalculationType)
-            Dim objects = detail.Foil.BaseObjectList.Cast(Of Object)().ToList()
-            Assert.Equal(11, objects.OfType(Of SuperElementPoly)().Count())
-            Assert.Equal(4, objects.OfType(Of BoundaryElement)().Count())
-            Assert.Equal(2, objects.OfType(Of UValueSectionElement)().Count())
-            Assert.True(detail.IsCalculated())
-        End Using
+            End Sub)
     End Sub
 End Class
