@@ -486,7 +486,7 @@ Partial Public Class Form_Beiblatt2
         Try
             'Navigations-XML-Datei laden
             '-------------------------------------------------------------
-            Dim XML_Datei As New System.Xml.XmlTextReader(My.Application.Info.DirectoryPath & "\Plugins\C1BB2\NavDaten.XML")
+            Dim XML_Datei As New System.Xml.XmlTextReader((My.Application.Info.DirectoryPath & "\PlugIns\C1BB2\NavDaten.XML").Replace("\"c, System.IO.Path.DirectorySeparatorChar))
             ' With no resolver, external DTDs and entity references named in NavDaten.XML are not
             ' fetched while reading.
             XML_Datei.XmlResolver = Nothing

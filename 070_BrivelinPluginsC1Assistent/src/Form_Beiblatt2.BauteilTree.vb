@@ -60,7 +60,7 @@ Partial Public Class Form_Beiblatt2
                     Textfeld_Ausfuehrungsart.Text = Trim(.Ausfuehrungsart1 & " " & .Ausfuehrungsart2 & " " & .Ausfuehrungsart3)
                     Textfeld_Quelle.Text = .Quelle
                     Textfeld_Bemerkung.Text = .Bemerkung
-                    Dim Datei As String = My.Application.Info.DirectoryPath & "\Plugins\C1BB2\" & Bild & ".png"
+                    Dim Datei As String = (My.Application.Info.DirectoryPath & "\PlugIns\C1BB2\" & Bild & ".png").Replace("\"c, System.IO.Path.DirectorySeparatorChar)
                     If System.IO.File.Exists(Datei) Then PictureBox1.Image = Image.FromFile(Datei)
                     Exit For
                 End If
