@@ -143,7 +143,7 @@ Public Class C1AssistentTests
                                 counts.Add(CType(Find(f, name), AdvTree).Nodes.Count)
                             Next
                             If counts(1) = 0 Then f.Close() : Return Nothing
-                            Dim tree = CType(Find(f, "BauteilTreeMonolitisch"), AdvTree)
+                            Dim tree = CType(Find(f, "BauteilTreeInnenwand"), AdvTree)
                             tree.SelectedNode = tree.Nodes(0)
                             shown = Find(f, "Textfeld_Bezeichnung").Text
                             f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_OK"), Button).PerformClick))
@@ -158,7 +158,7 @@ Public Class C1AssistentTests
                     Sub() window.InvokeToolClickEvent(Tool(toolbars, "DIN 4108 - Beiblatt 2")))
                 Assert.All(counts, Sub(c) Assert.True(c > 0))
                 Assert.Equal(5, counts.Count)
-                Assert.StartsWith("7.2.2", shown)
+                Assert.StartsWith("7.2.1", shown)
                 Assert.Equal(shown, opened)
 
                 ' Cancel: the form closes and no builder opens.
