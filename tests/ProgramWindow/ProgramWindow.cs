@@ -182,6 +182,8 @@ namespace Torvolio.Tests
                 controls.OfType<Torvolio.CyGUI.Controls.AutoCompleteComboBox>().Single().Text = fileName;
             }
             return form.AcceptButton as Button ?? controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+        }
+
         /// <summary>Runs an action while a user answers each file dialog that comes up by typing the given path as
         /// its file name and opening it; returns the texts of the dialogs answered.</summary>
         public static List<string> ChoosingFile(string path, Action action)
