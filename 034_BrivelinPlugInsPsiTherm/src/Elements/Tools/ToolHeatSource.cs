@@ -27,7 +27,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			Result result = base.TransferPoint(point);
 			if (result == Result.Done)
 			{
-				CreateHeatSource();
+				CreateArea();
 				return Result.GoOn;
 			}
 			return result;
@@ -38,7 +38,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			Result result = base.OnKeyDown(sender, e, viewMap);
 			if (result == Result.Done && poly.PointCount >= MinimumPointCount)
 			{
-				CreateHeatSource();
+				CreateArea();
 				return Result.GoOn;
 			}
 			return result;
@@ -49,13 +49,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			Result result = base.Finish(aborted);
 			if (!aborted && result == Result.Done)
 			{
-				CreateHeatSource();
+				CreateArea();
 				return Result.GoOn;
 			}
 			return result;
 		}
 
-		private void CreateHeatSource()
+		/// <summary>Inserts the closed polygon drawn as the tool's element (a heat source here).</summary>
+		protected virtual void CreateArea()
 		{
 			try
 			{

@@ -13,19 +13,19 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 {
 	/// <summary>
 	/// Draws polygonal material areas (super elements) into the detail of the foil, one a closed polygon, with
-	/// the tool's material properties (at start the registered ones of SuperElementPoly).
+	/// the tool's material properties (at start the registered ones of SuperElementPoly); it takes its points as the
+	/// heat source tool does.
 	/// </summary>
-	public class ToolSuperElementPoly : ToolPolygon
+	public class ToolSuperElementPoly : ToolHeatSource
 	{
 		private readonly SuperElementBaseProperties superProps;
 		private readonly Filled2DProperties props2D;
 
 		public ToolSuperElementPoly(Document doc, BFoil foil, string undoText)
-			: base(doc, foil, undoText, null, ExclusiveMode.Nestable, PolyType.Closed)
+			: base(doc, foil, undoText)
 		{
 			superProps = PropertiesOf<SuperElementBaseProperties>(typeof(SuperElementPoly)) ?? new SuperElementBaseProperties(typeof(SuperElementPoly), 0);
 			props2D = PropertiesOf<Filled2DProperties>(typeof(SuperElementPoly)) ?? new Filled2DProperties(typeof(SuperElementPoly), 0, Filled2DType.Poly);
-			CreateDefaultCursor(false);
 		}
 
 		/// <summary>
@@ -50,40 +50,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			}
 		}
 
-		protected override Result TransferPoint(Vector3 point)
-		{
-			Result result = base.TransferPoint(point);
-			if (result == Result.Done)
-			{
-				CreateArea();
-				return Result.GoOn;
-			}
-			return result;
-		}
-
-		public override Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
-		{
-			Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Result.Done && poly.PointCount >= MinimumPointCount)
-			{
-				CreateArea();
-				return Result.GoOn;
-			}
-			return result;
-		}
-
-		public override Result Finish(bool aborted)
-		{
-			Result result = base.Finish(aborted);
-			if (!aborted && result == Result.Done)
-			{
-				CreateArea();
-				return Result.GoOn;
-			}
-			return result;
-		}
-
-		private void CreateArea()
+		protected override void CreateArea()
 		{
 			try
 			{
