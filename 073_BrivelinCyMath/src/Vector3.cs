@@ -38,6 +38,15 @@ namespace Torvolio.CyMath
       this.z = z;
     }
 
+    /// <summary>
+    /// Point of the plane z = 0.
+    /// </summary>
+    public Vector3(double x, double y)
+    {
+      this.x = x;
+      this.y = y;
+    }
+
     public Vector3(double x, double y, double z, object tag)
     {
       this.x = x;

@@ -31,7 +31,7 @@ namespace devDept
 
 namespace devDept.Graphics
 {
-    public class Camera
+    public partial class Camera
     {
         public Camera() { ViewNormal = new Vector3D(0, 0, -1); }
         /// <summary>The direction the camera looks in.</summary>
@@ -41,9 +41,9 @@ namespace devDept.Graphics
 
 namespace devDept.Eyeshot
 {
-    public enum selectionFilterType { None, Entity, Face, Edge, Vertex, Block }
+    public enum selectionFilterType { None, Entity, Face, Edge, Vertex, Block, FullAssembly }
 
-    public enum actionType { None, SelectByPick, SelectByBox, SelectVisibleByPick, SelectVisibleByBox, Rotate, Pan, Zoom }
+    public enum actionType { None, SelectByPick, SelectByBox, SelectVisibleByPick, SelectVisibleByBox, Rotate, Pan, Zoom, SelectVisibleByPickDynamic }
 
     public class Material
     {
@@ -70,6 +70,53 @@ namespace devDept.Eyeshot
 
     public class EntityCollection : EntityList
     {
+        /// <summary>The pieces of the composite entities (the curves of composite curves), as new entities on their
+        /// composite's layer; the composites stay. What the two flags select is not known from the callers (both pass
+        /// false).</summary>
+        public Entity[] Explode(bool first, bool second)
+        {
+            var pieces = new List<Entity>();
+            foreach (Entity e in this)
+            {
+                var composite = e as CompositeCurve;
+                if (composite == null)
+                    continue;
+                foreach (Entity curve in composite.CurveList)
+                {
+                    var piece = (Entity)curve.Clone();
+                    piece.LayerName = composite.LayerName;
+                    piece.Color = composite.Color;
+                    pieces.Add(piece);
+                }
+            }
+            return pieces.ToArray();
+        }
+
+        public void ClearSelection()
+        {
+            foreach (Entity e in this)
+                e.Selected = false;
+        }
+
+        public void DeleteSelected()
+        {
+            RemoveAll(e => e.Selected);
+        }
+    }
+
+    /// <summary>A drawing layer: name, colour and whether its entities show.</summary>
+    public class Layer
+    {
+        public Layer(string name) { Name = name; Visible = true; Color = Color.Black; }
+        public string Name { get; private set; }
+        public bool Visible { get; set; }
+        public Color Color { get; set; }
+    }
+
+    public class LayerKeyedCollection : KeyedCollection<string, Layer>
+    {
+        public LayerKeyedCollection() : base(StringComparer.OrdinalIgnoreCase) { }
+        protected override string GetKeyForItem(Layer item) { return item.Name; }
     }
 }
 
@@ -79,6 +126,13 @@ namespace devDept.Eyeshot.Control
     public class Viewport
     {
         public Viewport() { Camera = new Graphics.Camera(); }
+
+        /// <summary>A viewport as the designer lays it out: its display settings draw nothing here, so only the
+        /// camera is kept.</summary>
+        public Viewport(Point location, Size size, BackgroundSettings background, Graphics.Camera camera, ToolBar[] toolBars, Legend[] legends, Histogram histogram, displayType displayMode, bool showHiddenLines, bool lighting, bool autoHideToolBars, bool autoHideLegend, Grid[] grids, OriginSymbol[] originSymbols, bool showOriginSymbol, RotateSettings rotate, ZoomSettings zoom, PanSettings pan, NavigationSettings navigation, CoordinateSystemIcon coordinateSystemIcon, ViewCubeIcon viewCube, viewType initialView)
+        {
+            Camera = camera;
+        }
 
         public Graphics.Camera Camera { get; private set; }
 
@@ -92,6 +146,15 @@ namespace devDept.Eyeshot.Control
         public linearUnitsType Units { get; set; }
     }
 
+    public class ViewportList : List<Viewport>
+    {
+        public new int Add(Viewport viewport)
+        {
+            base.Add(viewport);
+            return Count - 1;
+        }
+    }
+
     public class Workspace : UserControl
     {
         public Workspace()
@@ -101,7 +164,17 @@ namespace devDept.Eyeshot.Control
             Materials = new MaterialKeyedCollection();
             CurrentBlock = new CurrentBlockInfo { Units = linearUnitsType.Millimeters };
             ActiveViewport = new Viewport();
+            Layers = new LayerKeyedCollection();
+            Viewports = new ViewportList();
         }
+
+        public enum assemblySelectionType { Leaf, Branch, Entity }
+
+        public assemblySelectionType AssemblySelectionMode { get; set; }
+        public LayerKeyedCollection Layers { get; private set; }
+
+        /// <summary>The viewports that the designer adds (the first is the active one).</summary>
+        public ViewportList Viewports { get; private set; }
 
         public BlockKeyedCollection Blocks { get; private set; }
         public EntityCollection Entities { get; private set; }
@@ -147,8 +220,20 @@ namespace devDept.Eyeshot.Control
     }
 
     /// <summary>The model control: holds what the workspace holds; draws nothing.</summary>
-    public class Design : Workspace
+    public class Design : Workspace, System.ComponentModel.ISupportInitialize
     {
+        public ProgressBar ProgressBar { get; set; }
+        public DisplayModeSettingsRendered Rendered { get; set; }
+
+        public void BeginInit() { }
+        public void EndInit() { }
+
+        /// <summary>Turns the camera to a standard view: nothing is drawn, so nothing changes.</summary>
+        public void SetView(viewType view) { }
+
+        /// <summary>Fits the camera to the model: nothing is drawn, so nothing changes.</summary>
+        public void ZoomFit() { }
+
         public selectionFilterType SelectionFilterMode { get; set; }
         public actionType ActionMode { get; set; }
 

@@ -32,6 +32,8 @@ namespace devDept.Eyeshot.Entities
         public string MaterialName { get; set; }
         /// <summary>The IFC data an IFC reader attaches to the entity it made (null otherwise).</summary>
         public IfcProperties IfcProperties { get; set; }
+        public bool Selected { get; set; }
+        public bool Visible { get; set; } = true;
 
         /// <summary>The points that make the entity (transformed with it, spanning its box).</summary>
         protected internal virtual IEnumerable<Point3D> Points { get { return Enumerable.Empty<Point3D>(); } }
@@ -306,7 +308,7 @@ namespace devDept.Eyeshot.Entities
         }
     }
 
-    public class Text : Entity
+    public partial class Text : Entity
     {
         public enum alignmentType { TopLeft, TopCenter, TopRight, MiddleLeft, MiddleCenter, MiddleRight, BaselineLeft, BaselineCenter, BaselineRight, BottomLeft, BottomCenter, BottomRight }
 

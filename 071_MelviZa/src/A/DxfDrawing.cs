@@ -1,13 +1,13 @@
 namespace A
 {
     using MelviZa.Dxf.Forms;
-    using Brivelin.CyCore;
-    using Brivelin.CyCore.Collections;
-    using Brivelin.CyCore.V2D;
-    using Brivelin.CyGUI.Drawing;
-    using Brivelin.CyMath;
-    using Brivelin.CyMath.Geo2D;
-    using Brivelin.PrilaZo;
+    using Torvolio.CyCore;
+    using Torvolio.CyCore.Collections;
+    using Torvolio.CyCore.V2D;
+    using Torvolio.CyGUI.Drawing;
+    using Torvolio.CyMath;
+    using Torvolio.CyMath.Geo2D;
+    using Torvolio.PrilaZo;
     using devDept.Eyeshot;
     using devDept.Eyeshot.Control;
     using devDept.Eyeshot.Entities;

@@ -12,6 +12,7 @@ namespace FenviVan.MelvaTix.Tools
 		Angle,
 		Length,
 		PIXEL,
-		FLAT
+		FLAT,
+		Generic
 	}
 }

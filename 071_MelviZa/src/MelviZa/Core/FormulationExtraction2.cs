@@ -7,12 +7,10 @@ using devDept.Eyeshot.Entities;
 using devDept.Eyeshot.Control;
 using devDept.Geometry;
 using devDept.Graphics;
-using Brivelin.CyMath;
-using Brivelin.CyMath.Geo2D;
-using Brivelin.PrilaZo;
-using Brivelin.PrilaZo.Util;
-using Brivelin.CyMath.Solvers;
-using Brivelin.CyMath.Geo3D;
+using Torvolio.CyMath;
+using Torvolio.CyMath.Geo2D;
+using Torvolio.PrilaZo;
+using Torvolio.CyMath.Geo3D;
 using MelviZa.Ifc;
 
 namespace MelviZa.Core

@@ -89,6 +89,7 @@ namespace Torvolio.CyGUI.Drawing
 	{
 		Top,
 		Center,
-		Bottom
+		Bottom,
+		Middle
 	}
 }

@@ -1,4 +1,4 @@
-using Brivelin.CyCore;
+using Torvolio.CyCore;
 using devDept.Eyeshot.Translators;
 using System.ComponentModel;
 using System.Drawing;

@@ -1,10 +1,10 @@
 namespace MelviZa.Dxf.Forms {
     using A;
-    using Brivelin.AECPlus;
-    using Brivelin.AECPlus.Tools;
-    using Brivelin.CyCore;
-    using Brivelin.CyGUI;
-    using Brivelin.PrilaZo;
+    using FenviVan.MelvaTix;
+    using FenviVan.MelvaTix.Tools;
+    using Torvolio.CyCore;
+    using Torvolio.CyGUI;
+    using Torvolio.PrilaZo;
     using devDept.Eyeshot;
     using devDept.Eyeshot.Control;
     using devDept.Eyeshot.Entities;
@@ -23,8 +23,8 @@ namespace MelviZa.Dxf.Forms {
 
     public class ImportDlg3 : Form {
         private ReadFileAsync fileReader;
-        private AX importer;
-        private AX previewImporter;
+        private DxfDrawing importer;
+        private DxfDrawing previewImporter;
         private IView view;
         private double scale;
         private string fileName;
@@ -82,8 +82,8 @@ namespace MelviZa.Dxf.Forms {
             {
                 // The final import uses the current scale and the target view. It converts what is
                 // visible in the design at this moment.
-                this.importer = new AX(this.view, this.scale, this.design, this.fileName);
-                this.importer.L(false);
+                this.importer = new DxfDrawing(this.view, this.scale, this.design, this.fileName);
+                this.importer.Load(false);
             }
             catch (Exception exception)
             {
@@ -119,7 +119,7 @@ namespace MelviZa.Dxf.Forms {
                 Entity[] entities = this.design.Entities.Explode(false, false);
                 foreach (Entity entity in entities)
                 {
-                    entity.Color = AX.ik(entity);
+                    entity.Color = DxfDrawing.GetEntityColor(entity);
                 }
                 this.design.Entities.AddRange(entities);
                 this.design.SetView(viewType.Trimetric);
@@ -159,8 +159,8 @@ namespace MelviZa.Dxf.Forms {
         {
             // Only entities on layers in AX.ij's list count toward the bounds, so hidden layers
             // are left out of the displayed size.
-            Brivelin.CyMath.Geo2D.BBox2 bounds = new Brivelin.CyMath.Geo2D.BBox2();
-            List<string> layerNames = AX.ij(this.design);
+            Torvolio.CyMath.Geo2D.BBox2 bounds = new Torvolio.CyMath.Geo2D.BBox2();
+            List<string> layerNames = DxfDrawing.GetLayerNames(this.design);
             for (int i = 0; i < this.design.Entities.Count<Entity>(); i++)
             {
                 Entity entity = this.design.Entities[i];
@@ -178,15 +178,15 @@ namespace MelviZa.Dxf.Forms {
             }
             // Displayed size is the raw extent times the user scale times AX.L(design), rounded to
             // 2 decimals. For example, a 200-unit width with scale 0.5 and AX.L = 10 shows 1000.
-            double factor = this.scale * AX.L(this.design);
+            double factor = this.scale * DxfDrawing.GetUnitScale(this.design);
             this.widthLabel.Text = Math.Round((double) (bounds.Width * factor), 2).ToString() + FX.L(8999);
             this.heightLabel.Text = Math.Round((double) (bounds.Height * factor), 2).ToString() + FX.L(8999);
             // A separate importer at scale 1 with no view is run here only for its report. The
             // protocol button is enabled only when that report list is non-empty. This runs again
             // on every scale or layer change.
-            this.previewImporter = new AX(null, 1.0, this.design, null);
-            this.previewImporter.L(false);
-            this.protocolButton.Enabled = this.previewImporter.fl.Count > 0;
+            this.previewImporter = new DxfDrawing(null, 1.0, this.design, null);
+            this.previewImporter.Load(false);
+            this.protocolButton.Enabled = this.previewImporter.entityTypeCounts.Count > 0;
         }
 
         private void layersListView_Click(object sender, EventArgs e)
@@ -332,7 +332,7 @@ namespace MelviZa.Dxf.Forms {
         private void protocolButton_Click(object sender, EventArgs e)
         {
             ImportProtocolcs dialog = new ImportProtocolcs();
-            dialog.L(this.previewImporter);
+            dialog.WriteStatistics(new MelviZa.Dxf.Translators.DxfImportProtocol(this.previewImporter.entityTypeCounts));
             DialogResult result = dialog.ShowDialog();
         }
 
@@ -500,7 +500,7 @@ namespace MelviZa.Dxf.Forms {
             this.widthCaptionLabel.TabIndex = 0x12;
             this.widthCaptionLabel.Text = FX.L(9343);
             this.scaleBox.BackColor = SystemColors.Control;
-            this.scaleBox.BatiValueType = eBatiNumericValueType.Generic;
+            this.scaleBox.BatiValueType = eRennotraNumericValueType.Generic;
             this.scaleBox.DecimalPlaces = 6;
             this.scaleBox.LabelWidth = 60;
             this.scaleBox.Location = new Point(0xb1, 0x28);
@@ -604,7 +604,7 @@ namespace MelviZa.Dxf.Forms {
         /// <summary>
         /// This is null until OK has been pressed and the AX constructor has succeeded.
         /// </summary>
-        public Brivelin.CyCore.V2D.V2DObjectList V2dObjects
+        public Torvolio.CyCore.V2D.V2DObjectList V2dObjects
         {
             get
             {
@@ -612,7 +612,7 @@ namespace MelviZa.Dxf.Forms {
                 {
                     return null;
                 }
-                return this.importer.fk;
+                return this.importer.dxfDrawObjects;
             }
         }
     }

@@ -12,6 +12,7 @@ using devDept.Eyeshot.Control;
 using devDept.Geometry;
 using devDept.Eyeshot.Entities;
 
+using MelviZa.Core;
 using MelviZa.Dxf.Translators;
 
 namespace MelviZa.Dxf.Forms
