@@ -1,5 +1,5 @@
 // Stand-in for the Eyeshot model control (devDept.Eyeshot: Workspace, Design, viewports, materials, work units):
-// it keeps blocks, entities and materials and answers picks from the geometry it holds; it draws nothing (no
+// it keeps blocks, entities, layers and materials and answers picks from the geometry it holds; it draws nothing (no
 // renderer), so nothing lies under the mouse cursor; the IFC reader reads no file and ends with an error result.
 using System;
 using System.Collections.Generic;
