@@ -5211,7 +5211,11 @@ namespace Torvolio.CyCore
 			None,
 			CreateItem,
 			DoNothing,
-			IsSet
+			IsSet,
+			// named by the ACP loader
+			NoPermission,
+			ActivateNoUndo,
+			NoUndo,
 			}
 		#endregion
 

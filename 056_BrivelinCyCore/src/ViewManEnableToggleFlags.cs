@@ -29,5 +29,8 @@ namespace Torvolio.CyCore
 		Procs = 1 << 17,
 		All = ~None,
 		all = ~None,
+		// named by the ACP loader
+		Animation = 1 << 18,
+		Geometry = 1 << 19,
 	}
 }

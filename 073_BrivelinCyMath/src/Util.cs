@@ -159,6 +159,15 @@ namespace Torvolio.CyMath
       return Math.Round(value);
     }
 
+    /// <summary>
+    /// A single precision value (as read from a file) as the double of its decimal digits: 0.3f gives 0.3, not
+    /// 0.30000001192092896.
+    /// </summary>
+    public static double Round(float value)
+    {
+      return (double)(decimal)value;
+    }
+
     public static double Round(double value, int digits)
     {
       return Math.Round(value, digits);

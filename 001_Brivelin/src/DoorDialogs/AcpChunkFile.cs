@@ -627,7 +627,7 @@ namespace DoorDialogs {
     /// Bits 0x2, 0x10, 0x100 and 0x400 are not mapped and are dropped.
     /// </summary>
     protected static RoomLabelProperties.RoomLabelFlags GetRoomLabelFlags(int acpValue) {
-      RoomLabelProperties.RoomLabelFlags flags = RoomLabelProperties.RoomLabelFlags.None;
+      RoomLabelProperties.RoomLabelFlags flags = 0;
       if (FlagSet.AnyFlagsSet(acpValue,(int)Flag1))
         flags |= RoomLabelProperties.RoomLabelFlags.FreeText;
       if (FlagSet.AnyFlagsSet(acpValue,(int)Flag4))

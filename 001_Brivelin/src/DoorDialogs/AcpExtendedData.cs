@@ -6,6 +6,7 @@ using Torvolio.CyPlugIn;
 using Torvolio.PrilaZo;
 using Torvolio.PrilaZo.Configuration;
 using Torvolio.PlugIns.AcpLoader;
+using ResourceHelper = Torvolio.PlugIns.AcpLoader.ResourceHelper;
 
 namespace DoorDialogs
 {

@@ -17,6 +17,7 @@ using Torvolio.CyVisu.Public;
 using Torvolio.CyVisu.Collections;
 using Torvolio.PlugIns.AcpLoader;
 using AcpImport.Elements;
+using ResourceHelper = Torvolio.PlugIns.AcpLoader.ResourceHelper;
 
 namespace DoorDialogs
 {
@@ -728,8 +729,8 @@ namespace DoorDialogs
                 bool doZoom = northArrow.InitializeUpdate();
                 // The arrow sits at the project origin plus the north offset. Origin (10,20) and
                 // NorthPos (1,2) give (11,22).
-                northArrow.OI().Position.CopyValuesFrom(new Vector2(this.projectInfo.Origin) + this.projectInfo.NorthPos);
-                northArrow.OI().Rotation = this.projectInfo.NorthAngle;
+                northArrow.Props.Position.CopyValuesFrom(new Vector2(this.projectInfo.Origin) + this.projectInfo.NorthPos);
+                northArrow.Props.Rotation = this.projectInfo.NorthAngle;
                 northArrow.FireAppliedData(null);
                 northArrow.FinalizeUpdate(doZoom);
             }

@@ -148,7 +148,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BStory story = this.Context.md(reader.ReadInt32());
+                    BStory story = this.Context.FindStoryById(reader.ReadInt32());
                     if ((story == null) || (story.CurrentFoil == null))
                     {
                         reader.BaseStream.Position = position + recordSize;
@@ -238,7 +238,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BStory story = this.Context.md(reader.ReadInt32());
+                    BStory story = this.Context.FindStoryById(reader.ReadInt32());
                     if ((story == null) || (story.CurrentFoil == null))
                     {
                         reader.BaseStream.Position = position + totalSize;
@@ -446,7 +446,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BStory story = this.Context.md(reader.ReadInt32());
+                    BStory story = this.Context.FindStoryById(reader.ReadInt32());
                     if ((story == null) || (story.CurrentFoil == null))
                     {
                         reader.BaseStream.Position = position + recordSize;
@@ -600,7 +600,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BFoil foil = this.Context.me(reader.ReadInt32());
+                    BFoil foil = this.Context.GetFoilByStoryId(reader.ReadInt32());
                     reader.ReadInt32();
                     Int32 skipSize = reader.ReadInt32();
                     Int32 outlineSize = reader.ReadInt32();
@@ -683,7 +683,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BFoil foil = this.Context.me(reader.ReadInt32());
+                    BFoil foil = this.Context.GetFoilByStoryId(reader.ReadInt32());
                     Int32 outlineSize = reader.ReadInt32();
                     if (foil == null)
                     {
@@ -772,7 +772,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BFoil foil = this.Context.me(reader.ReadInt32());
+                    BFoil foil = this.Context.GetFoilByStoryId(reader.ReadInt32());
                     if (foil == null)
                     {
                         reader.BaseStream.Position = position + recordSize;
@@ -885,7 +885,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BFoil foil = this.Context.me(reader.ReadInt32());
+                    BFoil foil = this.Context.GetFoilByStoryId(reader.ReadInt32());
                     if (foil == null)
                     {
                         reader.BaseStream.Position = position + recordSize;
@@ -923,7 +923,7 @@ namespace DoorDialogs
                     }
                     props.SymbolFile = resource;
                     var textureMapping = new TextureMapping(reader) { PropsIndex = 0, MatIndex = 1 };
-                    var properties = new BasePropertiesCollList((BaseObject)null, 1);
+                    var properties = new BasePropertiesCollList((BasePropertiesCollList)null, 1);
                     properties.Add(props);
                     BaseChimney chimney = new BaseChimney(document, point, properties, storyFromFoil);
                     if (!Util.NearZero(props.Rotation))
@@ -973,7 +973,7 @@ namespace DoorDialogs
                         Logging.Log(this, (String.Format("BaseStream exceeded! (-> {0})", MethodBase.GetCurrentMethod().Name)), LoggingType.Error);
                         return true;
                     }
-                    BFoil foil = this.Context.me(reader.ReadInt32());
+                    BFoil foil = this.Context.GetFoilByStoryId(reader.ReadInt32());
                     if (foil == null)
                     {
                         reader.BaseStream.Position = position + recordSize;
@@ -1091,7 +1091,7 @@ namespace DoorDialogs
                     Color color = AcpChunkFile.ReadColor(reader);
                     Int32 level = reader.ReadByte();
                     reader.BaseStream.Position += 4L;
-                    BFoil foil = this.Context.me(level);
+                    BFoil foil = this.Context.GetFoilByStoryId(level);
                     if (foil == null)
                     {
                         reader.BaseStream.Position = (position + recordSize);
@@ -1155,7 +1155,7 @@ namespace DoorDialogs
                     Int32 level = reader.ReadByte();
                     reader.BaseStream.Position += 4L;
                     Int32 textLength = reader.ReadInt32();
-                    BFoil foil = this.Context.me(level);
+                    BFoil foil = this.Context.GetFoilByStoryId(level);
                     if (foil == null)
                     {
                         reader.BaseStream.Position = ((position + recordSize) + textLength) + 1L;
@@ -1176,7 +1176,7 @@ namespace DoorDialogs
                         textProps.CreateFontObject();
                         Vector3 offset = new Vector3(point, foil.WorkingPlane.PlanePoint.z);
                         offset.Translate(this.Origin);
-                        BText textObject = new BText(document, null, false, offset, textProps, false);
+                        BText textObject = new BText(document, null, false, offset, textProps);
                         document.Insert(textObject, foil, Document.UndoMode.NoPermission);
                         reader.BaseStream.Position = ((position + recordSize) + textLength) + 1L;
                     }
@@ -1275,7 +1275,7 @@ namespace DoorDialogs
                     Int32 offset = reader.ReadInt32();
                     Vector3 pos = new Vector3(AcpChunkFile.ReadVector2(reader));
                     pos.Translate(this.Origin);
-                    BStory story = this.Context.md(reader.ReadInt32());
+                    BStory story = this.Context.FindStoryById(reader.ReadInt32());
                     if ((story == null) || (story.CurrentFoil == null))
                     {
                         reader.BaseStream.Position = ((position + recordSize) + textureSize) + offset;
@@ -1500,7 +1500,7 @@ namespace DoorDialogs
                     Int64 position = reader.BaseStream.Position;
                     Int32 recordSize = reader.ReadInt32();
                     reader.BaseStream.Position += 4L;
-                    BFoil foil = this.Context.me(reader.ReadInt32());
+                    BFoil foil = this.Context.GetFoilByStoryId(reader.ReadInt32());
                     Int32 nameLength = reader.ReadInt32();
                     Int32 extraSize = reader.ReadInt32();
                     if (foil == null)
@@ -1773,7 +1773,7 @@ namespace DoorDialogs
             Int32 recordSize = reader.ReadInt32();
             reader.BaseStream.Position += 4L;
             BEnvironment environment = AECManager.GetEnvironment(document);
-            BFoil foil = this.Context.me(reader.ReadInt32());
+            BFoil foil = this.Context.GetFoilByStoryId(reader.ReadInt32());
             Vector3 point = new Vector3(AcpChunkFile.ReadVector2(reader), (foil != null) ? foil.WorkingPlane.PlanePoint.z : 0.0);
             point.Translate(this.Origin);
             AcpChunkFile.SkipIntCount(reader, 1);
@@ -1858,7 +1858,7 @@ namespace DoorDialogs
             reader.ReadSingle();
             Int32 textureSize = reader.ReadInt32();
             Int32 offset = reader.ReadInt32();
-            BStory story = this.Context.md(reader.ReadInt32());
+            BStory story = this.Context.FindStoryById(reader.ReadInt32());
             BFoil foil = (story != null) ? story.CurrentFoil : null;
             if ((story == null) || (foil == null))
             {

@@ -79,6 +79,8 @@ namespace FenviVan.MelvaTix
 		/// A listener supplies the line style of a bar's top section.
 		/// </summary>
 		ProvideTopSectionLinestyle,
+		// named by the ACP loader
+		Unknown,
 	
 	}
 }

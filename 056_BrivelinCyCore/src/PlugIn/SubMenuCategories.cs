@@ -34,5 +34,7 @@ namespace Torvolio.CyCore.PlugIn
 		HelpPlugIn,
 		HelpOther,
 		Help_HelpTopics,
+		// named by the ACP loader
+		PlugInAbout,
 	}
 }

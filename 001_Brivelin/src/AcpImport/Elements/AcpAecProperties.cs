@@ -762,7 +762,7 @@ namespace AcpImport.Elements
 				{
 					if ((visMat != null) && (visMat.HasTexture))
 					{
-						TextureReference txRecord = importData.GetAcpTextureRecord(texIndex);
+						TextureReference txRecord = importData.FindTextureById(texIndex);
 						if ((txRecord != null) && (txRecord.Texture != null))
 							visMat.BaseTexture = txRecord.Texture;
 					}
@@ -776,7 +776,7 @@ namespace AcpImport.Elements
 				IAECMaterial mat = aecProps.Materials[matIndex];
 				if (this.textured)
 				{
-					TextureReference txRecord = importData.GetAcpTextureRecord(texIndex);
+					TextureReference txRecord = importData.FindTextureById(texIndex);
 					if ((txRecord != null) && (txRecord.Texture != null) && 
 						(mat.VisuMaterial != null))
 						mat.VisuMaterial.BaseTexture = txRecord.Texture;

@@ -36,7 +36,7 @@ namespace AcpImport.Elements
 
 			// Mesh files are shared: an already registered file reuses its index, otherwise a new
 			// entry is appended and its index is Count before the add.
-			meshID = data.GetMeshObjectIndex(meshFile);
+			meshID = data.FindMeshObjectIndex(meshFile);
 			if (meshID < 0)
 			{
 				meshID = data.MeshObjects.Count;

@@ -22,6 +22,8 @@ namespace Torvolio.PrilaZo
         /// <summary>An exception created to be thrown.</summary>
         ExceptionThrown,
         /// <summary>An exception logged as it is (the opening construction plug-in's logs).</summary>
-        Exception
+        Exception,
+        // named by the ACP loader
+        Bad,
     }
 }

@@ -68,6 +68,9 @@ namespace Torvolio.CaltaRa
 		LightBulbllComponent,
 		RadiatorComponent,
 		LightStripComponent,
-		PLUFile
+		PLUFile,
+		// named by the ACP loader
+		Window,
+		RoofWindow,
 	}
 }

@@ -39,6 +39,11 @@ namespace Torvolio.PrilaZo.IO {
         MeshData,
         None,
         GenericData,
+        // named by the ACP loader
+        Archicad,
+        ArchicadScene,
+        CyCore,
+        ObjectSineVisuFile,
         Unknown = 98,
         Custom = 99,
     }

@@ -29,5 +29,7 @@ namespace Torvolio.CaltaRa.Elements
         /// Only the element itself is adjusted, with no intersection against the other elements.
         /// </summary>
         AdjustItselfOnly,
+        // named by the ACP loader
+        ClipToProfile,
     };
 }

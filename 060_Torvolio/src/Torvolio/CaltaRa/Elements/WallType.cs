@@ -22,6 +22,13 @@ namespace Torvolio.CaltaRa.Elements
         FacadeElements,
         StripFoundation,
         Half_Timbered,
-        Circular
+        Circular,
+        // named by the ACP loader
+        BearerHorizontal,
+        BearerVertical,
+        Chimney,
+        Default,
+        Exterior,
+        Interior,
     }
 }

@@ -7,6 +7,8 @@ namespace Torvolio.CaltaRa.Elements
 	{
 		Center,
 		Left,
-		Right
+		Right,
+		// named by the ACP loader
+		OnPerpendicular,
 	}
 }

@@ -10,6 +10,9 @@ namespace Torvolio.CaltaRa.Model
 		CurrentBuilding,
 		CurrentStory,
 		CurrentFoil,
-		GivenObject
+		GivenObject,
+		// named by the ACP loader
+		ForFoil,
+		SubTree,
 	}
 }

@@ -109,6 +109,15 @@ namespace Torvolio.CaltaRa.Model
             WoFlVAreaType         = 0x0400, // Strings will be retrieved from resource
             WoFlVArea             = 0x0800, // Strings will be retrieved from resource
             Notice                = 0x1000, // Strings will be retrieved from resource
+            // named by the ACP loader
+            FreeText              = 0x2000,
+            Division              = 0x4000,
+            Number                = 0x8000,
+            Area                  = 0x10000,
+            FinishedFloor         = 0x20000,
+            Diameter              = 0x40000,
+            FinishedCeiling       = 0x80000,
+            Volume                = 0x100000,
         }
         #endregion
 

@@ -14,6 +14,8 @@ namespace Torvolio.CaltaRa.Model
 		FinishedCeiling,
 		UnfinishedCeiling,
 		StoryTopLevel,
-		FinishedFloorEvenWithoutRoom
+		FinishedFloorEvenWithoutRoom,
+		// named by the ACP loader
+		FloorLevel,
 	}
 }

@@ -35,7 +35,13 @@ namespace Torvolio.CyGUI.Base
 		/// <summary>
 		/// 4096 leaves bit 2048 unused between OptionsButton and this flag.
 		/// </summary>
-		HtmlHelpButton = 4096
+		HtmlHelpButton = 4096,
+		// named by the ACP loader
+		ResizableDialog = 8192,
+		DataFeedbackBottom = 16384,
+		CenterParent = 32768,
+		FixedDialog = 65536,
+		All = ~None,
 	}
 
 	public enum DialogDataEventType
@@ -127,6 +133,17 @@ namespace Torvolio.CyGUI.Base
 		DialogIndeterminate,
 		OK,
 		Failed,
-		DataUpdated
+		DataUpdated,
+		// named by the ACP loader
+		Busy,
+		ControlsUpdated,
+		DataNull,
+		DataRead,
+		DataUpdateCalled,
+		DataWritten,
+		IllegalArgument,
+		InvalidData,
+		NoError_DialogUpdated,
+		NotHandled,
 	}
 }

@@ -14,7 +14,9 @@ namespace Torvolio.CyGUI.Controls
 		Patterns,
 		AECElements,
 		ObjectGroups,
-		Railings
+		Railings,
+		// named by the ACP loader
+		Doors,
 	}
 
 	/// <summary>
@@ -89,7 +91,9 @@ namespace Torvolio.CyGUI.Controls
 		Energy,
 		/// <summary>Specific yield: energy per installed peak power (kWh/kWp).</summary>
 		KWhPerKWp,
-		MilliMeter
+		MilliMeter,
+		// named by the ACP loader
+		Measure,
 	}
 
 	internal enum ShellItemType

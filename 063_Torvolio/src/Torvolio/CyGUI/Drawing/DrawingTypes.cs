@@ -30,7 +30,11 @@ namespace Torvolio.CyGUI.Drawing
 		Symbol,
 		PathGradient,
 		CustomHatch,
-		Transparent
+		Transparent,
+		// named by the ACP loader
+		HatchFill,
+		HorzFill,
+		VertFill,
 	}
 
 	public enum HAlignment

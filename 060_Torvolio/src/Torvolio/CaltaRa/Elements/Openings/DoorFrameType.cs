@@ -7,6 +7,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
 	{
 		None,
 		Block,
-		Enclosing
+		Enclosing,
+		// named by the ACP loader
+		InnerFrame,
 	}
 }

@@ -8,6 +8,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
     public enum HoleType
     {
         Wall,
-        Ceiling
+        Ceiling,
+        // named by the ACP loader
+        Openable,
     }
 }

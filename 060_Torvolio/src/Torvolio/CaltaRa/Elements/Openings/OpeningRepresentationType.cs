@@ -9,6 +9,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
     {
         Default,
         ObjectMesh,
-        ObjectSymbol
+        ObjectSymbol,
+        // named by the ACP loader
+        Object,
     }
 }

@@ -7,6 +7,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
 	{
 		None,
 		Inside,
-		Outside
+		Outside,
+		// named by the ACP loader
+		Left,
 	}
 }

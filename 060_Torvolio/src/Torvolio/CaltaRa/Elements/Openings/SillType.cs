@@ -7,6 +7,9 @@ namespace Torvolio.CaltaRa.Elements.Openings
 	{
 		None,
 		Massive,
-		Profile
+		Profile,
+		// named by the ACP loader
+		Invisible,
+		PhysicalObjectOnly,
 	}
 }

@@ -15,5 +15,12 @@ namespace Torvolio.CaltaRa.Elements.Roof
         DormerTrapezWing,
         DormerArcWing,
         DormerEyebrowWing,
+        // named by the ACP loader
+        FlatSide,
+        Gable,
+        Plain,
+        True,
+        Unknown,
+        VerticalSide,
     }
 }

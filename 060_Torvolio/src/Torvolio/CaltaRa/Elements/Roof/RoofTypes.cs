@@ -34,7 +34,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Hip = 3,
         Trapezoidal = 4,
         Arc = 5,
-        Eyebrow = 6
+        Eyebrow = 6,
+        // named by the ACP loader
+        Arched = 7,
+        Arched3 = 8,
+        Gabled = 9,
+        Hipped = 10,
+        Simple = 11,
+        Trapez = 12,
     }
     /// <summary>
     /// nothing is 0, so the default value is no principal cornice.

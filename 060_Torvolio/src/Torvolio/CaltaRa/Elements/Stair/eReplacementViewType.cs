@@ -8,6 +8,11 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		viewDefault,
 		viewHalfHalf,
 		viewOnlyHalf,
-		viewWithPartingLines
+		viewWithPartingLines,
+		// named by the ACP loader
+		Bumber,
+		NoVisualReplacement,
+		Symbol,
+		SymbolAndBumper,
 	}
 }

@@ -8,6 +8,11 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		WoodenStaircase,
 		SolidStaircase,
 		WoodenLanding,
-		SolidLanding
+		SolidLanding,
+		// named by the ACP loader
+		L_Quater,
+		L_Straight,
+		Quarter,
+		Straight,
 	}
 }

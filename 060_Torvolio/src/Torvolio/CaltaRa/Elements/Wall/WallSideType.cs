@@ -12,6 +12,9 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		Right,
 		Rear,
 		Left,
-		Front
+		Front,
+		// named by the ACP loader
+		Inside,
+		Outside,
 	}
 }
