@@ -43,7 +43,7 @@ internal class CasementTool : ToolRectangle {
   /// </summary>
   protected override Result TransferPoint (Vector3 point) {
     Result result = base.TransferPoint (point);
-    if (result == Result.DoneAccepted) {
+    if (result == Result.Done) {
       EnsureNodeCoordinates ();
       Points.Clear ();
       Count = 0;

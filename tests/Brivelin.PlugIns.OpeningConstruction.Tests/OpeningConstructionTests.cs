@@ -85,6 +85,35 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             });
         }
 
+        /// <summary>Casement, rectangle: in the new construction view (a raster of three by three fields of 1 m) the
+        /// user's mouse comes over the view and two raster nodes are picked; a casement is placed over the fields
+        /// between them, and the tool stays for the next casement.</summary>
+        [Fact]
+        public void TheCasementToolPlacesACasementOverThePickedFields()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D plan = NewPlan(window);
+                Document doc = plan.Document;
+                Type plugIn = PlugIn.PlugIn.GetType();
+                Type resources = plugIn.Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper");
+                Call(plugIn, null, "ConstructionTool_Click", plan, (Guid)Call(resources, null, "GetGuid", "ToolNew"));
+                View2D view = (View2D)doc.Views[doc.Views.Count - 1];
+                BFoil foil = (BFoil)view.ViewMap.ViewFoil;
+
+                Call(plugIn, null, "ToolCasementRectangular", view, (Guid)Call(resources, null, "GetGuid", "CasementTools"));
+                ProgramWindow.Mouse(view, "MouseMove", 20, 20, System.Windows.Forms.MouseButtons.None);
+                ProgramWindow.Point(2, 1);
+                ProgramWindow.Point(0, 0);
+
+                object casementObject = foil.BaseObjectList.Cast<object>().Single(o => o.GetType().Name == "CasementObject");
+                Casement casement = (Casement)casementObject.GetType().GetProperty("Casement").GetValue(casementObject);
+                Assert.Equal(new[] { 0, 0, 2, 1 }, new[] { casement.NodeLeftBottom.NodeX, casement.NodeLeftBottom.NodeY,
+                    casement.NodeRightTop.NodeX, casement.NodeRightTop.NodeY });
+                Assert.Equal("CasementTool", doc.ToolStack.Peek().GetType().Name);
+            });
+        }
+
         /// <summary>Open: a construction file (.afm) of 120 by 120 cm (its width and height dimensions) with two raster
         /// fields of 60 cm and a turn-tilt casement over the left field is read by the plug-in's loader and placed as the open tool places it after its file
         /// dialog: a construction view with the raster, the frame and the casement.</summary>

@@ -33,8 +33,7 @@ namespace Torvolio.CyCore.Tools
 			Point,
 			Object,
 			Abort,
-			Exit,
-			DoneAccepted
+			Exit
 		};
 
 		[Flags()]

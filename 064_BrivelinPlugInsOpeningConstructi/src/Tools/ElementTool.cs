@@ -47,7 +47,7 @@ public class ElementTool : ToolTwoPoints {
   /// </summary>
   protected override Result TransferPoint (Vector3 point) {
     Result result = base.TransferPoint (point);
-    if (result == Result.DoneAccepted) {
+    if (result == Result.Done) {
       EnsureNodeCoordinates ();
       startPoint = null;
       count = 0;
