@@ -7,7 +7,6 @@ using Torvolio.CaltaRa.Elements.OpeningConstruction;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 
-using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Objects
@@ -27,12 +26,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		{
 		}
 
-		/// <summary>
-		///		A new casement placed by the casement tool: the properties are cloned, so the tool's own
-		///		properties stay apart from the placed casement.
-		/// </summary>
-		internal CasementObject(Torvolio.CyCore.Document document, CasementProperties objectProp)
-			: base(document, BViewConstruction.casementDrawingPriority, null, (CasementProperties)((CyDialogData)objectProp).Clone())
+		internal CasementObject(Torvolio.CyCore.Document document, CasementProperties toolProps)
+			: base(document, BViewConstruction.casementDrawingPriority, toolProps)
 		{
 		}
 
@@ -44,37 +39,18 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		{
 		}
 
-		protected override string TypeNameKey
-		{
-			get { return "strCasementObject"; }
-		}
-
 		public override void Insert2DRep(ViewMan2D viewMan)
 		{
 			Casement theCasement = this.Casement;
 			if (theCasement == null || theCasement.Shape == null || theCasement.Shape.IsEmpty)
 				return;
-			viewMan.InsertPoly2(this, theCasement.Shape.Contour, lineCasement, FillProperties.Default,
-				V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+			InsertContour(viewMan, theCasement.Shape.Contour, lineCasement);
 			if (theCasement.Filling != null && theCasement.Filling.Shape != null && !theCasement.Filling.Shape.IsEmpty)
-				viewMan.InsertPoly2(this, theCasement.Filling.Shape.Contour, lineFilling, FillProperties.Default,
-					V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+				InsertContour(viewMan, theCasement.Filling.Shape.Contour, lineFilling);
 		}
 
-		public override object CloneUndo()
-		{
-			return new CasementObject(this);
-		}
+		public Casement CasementReference { get => this.reference; set => this.reference = value; }
 
-		public Casement CasementReference
-		{
-			get { return this.reference; }
-			set { this.reference = value; }
-		}
-
-		public Casement Casement
-		{
-			get { return this.Part; }
-		}
+		public Casement Casement => this.Part;
 	}
 }

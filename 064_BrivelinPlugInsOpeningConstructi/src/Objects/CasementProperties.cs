@@ -7,8 +7,6 @@ using Torvolio.CyMath.Geo2D;
 
 using Torvolio.CyCore;
 
-using Torvolio.CyGUI.Base;
-
 using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Objects
@@ -74,11 +72,6 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			if (casement is CasementPolygon)
 				return 1;
 			return 0;
-		}
-
-		public override object Clone()
-		{
-			return new CasementProperties(this);
 		}
 	}
 }

@@ -2,8 +2,12 @@ using System;
 using System.Runtime.Serialization;
 
 using Torvolio.CyCore;
+using Torvolio.CyCore.V2D;
 
 using Torvolio.CyGUI.Base;
+using Torvolio.CyGUI.Drawing;
+
+using Torvolio.CyMath.Geo2D;
 
 using Torvolio.PrilaZo;
 
@@ -29,6 +33,15 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			this.objectProps.Add(props);
 		}
 
+		/// <summary>
+		///		A new part placed by a tool: the tool's properties are cloned, so they stay apart from the
+		///		placed part.
+		/// </summary>
+		protected ConstructionPartObject(Document document, int drawingPriority, TProps toolProps)
+			: this(document, drawingPriority, null, (TProps)((CyDialogData)toolProps).Clone())
+		{
+		}
+
 		protected ConstructionPartObject(ConstructionPartObject<T, TProps> source) : base(source)
 		{
 			this.reference = source.reference;
@@ -38,11 +51,6 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		{
 			this.reference = null;
 		}
-
-		/// <summary>
-		///		The resource key of the object's type name.
-		/// </summary>
-		protected abstract string TypeNameKey { get; }
 
 		/// <summary>
 		///		The copy of the part that is drawn and edited.
@@ -70,8 +78,25 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			return false;
 		}
 
+		/// <summary>
+		///		Draws a contour of the part with the line given, unfilled.
+		/// </summary>
+		protected void InsertContour(ViewMan2D viewMan, Poly2 contour, LineProperties line)
+		{
+			viewMan.InsertPoly2(this, contour, line, FillProperties.Default,
+				V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+		}
+
 		public override void Insert3DRep(ViewMan3D viewMan)
 		{
+		}
+
+		/// <summary>
+		///		A copy made by the class's own copy constructor.
+		/// </summary>
+		public override object CloneUndo()
+		{
+			return Activator.CreateInstance(GetType(), this);
 		}
 
 		public override object Clone()
@@ -84,7 +109,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		public override string GetTypeName(TypeNameCase nameCase)
 		{
 			if (nameCase == TypeNameCase.Lower)
-				return ResourceHelper.GetString(TypeNameKey);
+				// The type name's resource key is "str" and the class name ("strFrameObject").
+				return ResourceHelper.GetString("str" + GetType().Name);
 			return base.GetTypeName(nameCase);
 		}
 	}

@@ -50,6 +50,14 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			get { return this.part; }
 		}
 
+		/// <summary>
+		///		A copy made by the class's own copy constructor.
+		/// </summary>
+		public override object Clone()
+		{
+			return Activator.CreateInstance(GetType(), this);
+		}
+
 		public override void CopyValuesTo(CyDialogData destination)
 		{
 			if (destination == null)

@@ -7,7 +7,6 @@ using Torvolio.CaltaRa.Elements.OpeningConstruction;
 using Torvolio.CyCore;
 using Torvolio.CyCore.V2D;
 
-using Torvolio.CyGUI.Base;
 using Torvolio.CyGUI.Drawing;
 
 using Torvolio.CyMath.Geo2D;
@@ -28,12 +27,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		{
 		}
 
-		/// <summary>
-		///		A new element placed by the element tool: the properties are cloned, so the tool's own
-		///		properties stay apart from the placed element.
-		/// </summary>
-		internal ElementObject(Torvolio.CyCore.Document document, ElementProperties objectProp)
-			: base(document, BViewConstruction.frameDrawingPriority, null, (ElementProperties)((CyDialogData)objectProp).Clone())
+		internal ElementObject(Torvolio.CyCore.Document document, ElementProperties toolProps)
+			: base(document, BViewConstruction.frameDrawingPriority, toolProps)
 		{
 		}
 
@@ -45,11 +40,6 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		{
 		}
 
-		protected override string TypeNameKey
-		{
-			get { return "strElementObject"; }
-		}
-
 		public override void Insert2DRep(ViewMan2D viewMan)
 		{
 			ElementBase theElement = this.Element;
@@ -58,24 +48,11 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 			Poly2 outline = theElement.CreateOutlinePoly2(0.0);
 			if (outline == null || outline.PointCount < 3)
 				return;
-			viewMan.InsertPoly2(this, outline, lineElement, FillProperties.Default,
-				V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+			InsertContour(viewMan, outline, lineElement);
 		}
 
-		public override object CloneUndo()
-		{
-			return new ElementObject(this);
-		}
+		public ElementBase ElementReference { get => this.reference; set => this.reference = value; }
 
-		public ElementBase ElementReference
-		{
-			get { return this.reference; }
-			set { this.reference = value; }
-		}
-
-		public ElementBase Element
-		{
-			get { return this.Part; }
-		}
+		public ElementBase Element => this.Part;
 	}
 }

@@ -5,8 +5,6 @@ using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
 using Torvolio.CyCore;
 
-using Torvolio.CyGUI.Base;
-
 using Torvolio.PrilaZo;
 
 namespace Brivelin.PlugIns.OpeningConstruction.Objects
@@ -51,11 +49,6 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		public ElementBase Element
 		{
 			get { return this.part; }
-		}
-
-		public override object Clone()
-		{
-			return new ElementProperties(this);
 		}
 	}
 }

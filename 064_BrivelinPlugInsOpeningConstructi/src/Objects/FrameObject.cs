@@ -35,38 +35,19 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		{
 		}
 
-		protected override string TypeNameKey
-		{
-			get { return "strFrameObject"; }
-		}
-
 		public override void Insert2DRep(ViewMan2D viewMan)
 		{
 			Frame theFrame = this.Frame;
 			if (theFrame == null || theFrame.Shape == null || theFrame.Shape.IsEmpty)
 				return;
-			viewMan.InsertPoly2(this, theFrame.Shape.Contour, lineFrame, FillProperties.Default,
-				V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+			InsertContour(viewMan, theFrame.Shape.Contour, lineFrame);
 			Poly2 inner = theFrame.CreateInnerContour();
 			if (inner != null && inner.PointCount > 2)
-				viewMan.InsertPoly2(this, inner, lineFrame, FillProperties.Default,
-					V2DObjectBehaviorFlags.Thickenable | V2DObjectBehaviorFlags.Angulable);
+				InsertContour(viewMan, inner, lineFrame);
 		}
 
-		public override object CloneUndo()
-		{
-			return new FrameObject(this);
-		}
+		public Frame FrameReference { get => this.reference; set => this.reference = value; }
 
-		public Frame FrameReference
-		{
-			get { return this.reference; }
-			set { this.reference = value; }
-		}
-
-		public Frame Frame
-		{
-			get { return this.Part; }
-		}
+		public Frame Frame => this.Part;
 	}
 }

@@ -3,12 +3,6 @@ using System.Runtime.Serialization;
 
 using Torvolio.CaltaRa.Elements.OpeningConstruction;
 
-using Torvolio.CyCore;
-
-using Torvolio.CyGUI.Base;
-
-using Torvolio.PrilaZo;
-
 namespace Brivelin.PlugIns.OpeningConstruction.Objects
 {
 	/// <summary>
@@ -32,11 +26,6 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 		public Frame Frame
 		{
 			get { return this.part; }
-		}
-
-		public override object Clone()
-		{
-			return new FrameProperties(this);
 		}
 	}
 }

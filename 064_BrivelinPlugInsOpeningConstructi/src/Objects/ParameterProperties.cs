@@ -7,8 +7,6 @@ using Torvolio.CyCore;
 
 using Torvolio.CyGUI.Base;
 
-using Torvolio.PrilaZo;
-
 namespace Brivelin.PlugIns.OpeningConstruction.Objects
 {
 	/// <summary>
@@ -51,11 +49,6 @@ namespace Brivelin.PlugIns.OpeningConstruction.Objects
 				args.PageContainer.PageNodes.Add(page);
 			FireAddedDialogPages(eventArgs);
 			return true;
-		}
-
-		public override object Clone()
-		{
-			return new ParameterProperties(this);
 		}
 	}
 }
