@@ -40,6 +40,12 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             return window.MdiChildren.Except(before).OfType<View2D>().Single();
         }
 
+        /// <summary>The id of one of the plug-in's tools (its resources).</summary>
+        static Guid ToolGuid(string name)
+        {
+            return (Guid)Call(PlugIn.PlugIn.GetType().Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper"), null, "GetGuid", name);
+        }
+
         static string[] ObjectsOf(BFoil foil)
         {
             return foil.BaseObjectList.Cast<object>().Select(o => o.GetType().Name).ToArray();
@@ -66,11 +72,9 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             {
                 View2D plan = NewPlan(window);
                 Document doc = plan.Document;
-                Type plugIn = PlugIn.PlugIn.GetType();
-                Guid toolNew = (Guid)Call(plugIn.Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper"), null, "GetGuid", "ToolNew");
                 int views = doc.Views.Count;
 
-                Call(plugIn, null, "ConstructionTool_Click", plan, toolNew);
+                Call(PlugIn.PlugIn.GetType(), null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
 
                 Assert.Equal(views + 1, doc.Views.Count);
                 BFoil foil = (BFoil)doc.Views[doc.Views.Count - 1].ViewMap.ViewFoil;
@@ -94,14 +98,12 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             ProgramWindow.Run(window =>
             {
                 View2D plan = NewPlan(window);
-                Document doc = plan.Document;
                 Type plugIn = PlugIn.PlugIn.GetType();
-                Type resources = plugIn.Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper");
-                Call(plugIn, null, "ConstructionTool_Click", plan, (Guid)Call(resources, null, "GetGuid", "ToolNew"));
-                View2D view = (View2D)doc.Views[doc.Views.Count - 1];
+                Call(plugIn, null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
+                View2D view = (View2D)plan.Document.Views[plan.Document.Views.Count - 1];
                 BFoil foil = (BFoil)view.ViewMap.ViewFoil;
 
-                Call(plugIn, null, "ToolCasementRectangular", view, (Guid)Call(resources, null, "GetGuid", "CasementTools"));
+                Call(plugIn, null, "ToolCasementRectangular", view, ToolGuid("CasementTools"));
                 ProgramWindow.Mouse(view, "MouseMove", 20, 20, System.Windows.Forms.MouseButtons.None);
                 ProgramWindow.Point(2, 1);
                 ProgramWindow.Point(0, 0);
@@ -110,7 +112,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
                 Casement casement = (Casement)casementObject.GetType().GetProperty("Casement").GetValue(casementObject);
                 Assert.Equal(new[] { 0, 0, 2, 1 }, new[] { casement.NodeLeftBottom.NodeX, casement.NodeLeftBottom.NodeY,
                     casement.NodeRightTop.NodeX, casement.NodeRightTop.NodeY });
-                Assert.Equal("CasementTool", doc.ToolStack.Peek().GetType().Name);
+                Assert.Equal("CasementTool", plan.Document.ToolStack.Peek().GetType().Name);
             });
         }
 
