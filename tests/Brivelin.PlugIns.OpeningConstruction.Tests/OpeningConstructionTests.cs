@@ -116,6 +116,29 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             });
         }
 
+        /// <summary>Element, mullion: in the new construction view two raster nodes one above the other are picked; a
+        /// mullion of the frame is placed between them.</summary>
+        [Fact]
+        public void TheElementToolPlacesAMullionBetweenThePickedNodes()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D plan = NewPlan(window);
+                Type plugIn = PlugIn.PlugIn.GetType();
+                Call(plugIn, null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
+                View2D view = (View2D)plan.Document.Views[plan.Document.Views.Count - 1];
+
+                Call(plugIn, null, "ToolElementMullion", view, ToolGuid("ElementTools"));
+                ProgramWindow.Mouse(view, "MouseMove", 20, 20, System.Windows.Forms.MouseButtons.None);
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 3);
+
+                object elementObject = ((BFoil)view.ViewMap.ViewFoil).BaseObjectList.Cast<object>().Single(o => o.GetType().Name == "ElementObject");
+                ElementFrame mullion = Assert.IsType<ElementFrameMullion>(elementObject.GetType().GetProperty("Element").GetValue(elementObject));
+                Assert.Equal(new[] { 1, 0, 1, 3 }, new[] { mullion.Node1.NodeX, mullion.Node1.NodeY, mullion.Node2.NodeX, mullion.Node2.NodeY });
+            });
+        }
+
         /// <summary>Open: a construction file (.afm) of 120 by 120 cm (its width and height dimensions) with two raster
         /// fields of 60 cm and a turn-tilt casement over the left field is read by the plug-in's loader and placed as the open tool places it after its file
         /// dialog: a construction view with the raster, the frame and the casement.</summary>
