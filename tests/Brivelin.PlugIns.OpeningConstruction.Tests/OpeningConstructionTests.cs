@@ -46,6 +46,19 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             return (Guid)Call(PlugIn.PlugIn.GetType().Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper"), null, "GetGuid", name);
         }
 
+        /// <summary>A new construction view (New window in a new plan) with one of the plug-in's tools started in it
+        /// by its handler, and the user's mouse over the view.</summary>
+        static View2D StartTool(MDIParent window, string handler, string toolId)
+        {
+            View2D plan = NewPlan(window);
+            Type plugIn = PlugIn.PlugIn.GetType();
+            Call(plugIn, null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
+            View2D view = (View2D)plan.Document.Views[plan.Document.Views.Count - 1];
+            Call(plugIn, null, handler, view, ToolGuid(toolId));
+            ProgramWindow.Mouse(view, "MouseMove", 20, 20, System.Windows.Forms.MouseButtons.None);
+            return view;
+        }
+
         static string[] ObjectsOf(BFoil foil)
         {
             return foil.BaseObjectList.Cast<object>().Select(o => o.GetType().Name).ToArray();
@@ -97,14 +110,8 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
         {
             ProgramWindow.Run(window =>
             {
-                View2D plan = NewPlan(window);
-                Type plugIn = PlugIn.PlugIn.GetType();
-                Call(plugIn, null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
-                View2D view = (View2D)plan.Document.Views[plan.Document.Views.Count - 1];
+                View2D view = StartTool(window, "ToolCasementRectangular", "CasementTools");
                 BFoil foil = (BFoil)view.ViewMap.ViewFoil;
-
-                Call(plugIn, null, "ToolCasementRectangular", view, ToolGuid("CasementTools"));
-                ProgramWindow.Mouse(view, "MouseMove", 20, 20, System.Windows.Forms.MouseButtons.None);
                 ProgramWindow.Point(2, 1);
                 ProgramWindow.Point(0, 0);
 
@@ -112,7 +119,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
                 Casement casement = (Casement)casementObject.GetType().GetProperty("Casement").GetValue(casementObject);
                 Assert.Equal(new[] { 0, 0, 2, 1 }, new[] { casement.NodeLeftBottom.NodeX, casement.NodeLeftBottom.NodeY,
                     casement.NodeRightTop.NodeX, casement.NodeRightTop.NodeY });
-                Assert.Equal("CasementTool", plan.Document.ToolStack.Peek().GetType().Name);
+                Assert.Equal("CasementTool", view.Document.ToolStack.Peek().GetType().Name);
             });
         }
 
@@ -123,13 +130,7 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
         {
             ProgramWindow.Run(window =>
             {
-                View2D plan = NewPlan(window);
-                Type plugIn = PlugIn.PlugIn.GetType();
-                Call(plugIn, null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
-                View2D view = (View2D)plan.Document.Views[plan.Document.Views.Count - 1];
-
-                Call(plugIn, null, "ToolElementMullion", view, ToolGuid("ElementTools"));
-                ProgramWindow.Mouse(view, "MouseMove", 20, 20, System.Windows.Forms.MouseButtons.None);
+                View2D view = StartTool(window, "ToolElementMullion", "ElementTools");
                 ProgramWindow.Point(1, 0);
                 ProgramWindow.Point(1, 3);
 
