@@ -40,6 +40,25 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             return window.MdiChildren.Except(before).OfType<View2D>().Single();
         }
 
+        /// <summary>The id of one of the plug-in's tools (its resources).</summary>
+        static Guid ToolGuid(string name)
+        {
+            return (Guid)Call(PlugIn.PlugIn.GetType().Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper"), null, "GetGuid", name);
+        }
+
+        /// <summary>A new construction view (New window in a new plan) with one of the plug-in's tools started in it
+        /// by its handler, and the user's mouse over the view.</summary>
+        static View2D StartTool(MDIParent window, string handler, string toolId)
+        {
+            View2D plan = NewPlan(window);
+            Type plugIn = PlugIn.PlugIn.GetType();
+            Call(plugIn, null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
+            View2D view = (View2D)plan.Document.Views[plan.Document.Views.Count - 1];
+            Call(plugIn, null, handler, view, ToolGuid(toolId));
+            ProgramWindow.Mouse(view, "MouseMove", 20, 20, System.Windows.Forms.MouseButtons.None);
+            return view;
+        }
+
         static string[] ObjectsOf(BFoil foil)
         {
             return foil.BaseObjectList.Cast<object>().Select(o => o.GetType().Name).ToArray();
@@ -66,11 +85,9 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
             {
                 View2D plan = NewPlan(window);
                 Document doc = plan.Document;
-                Type plugIn = PlugIn.PlugIn.GetType();
-                Guid toolNew = (Guid)Call(plugIn.Assembly.GetType("Brivelin.PlugIns.OpeningConstruction.ResourceHelper"), null, "GetGuid", "ToolNew");
                 int views = doc.Views.Count;
 
-                Call(plugIn, null, "ConstructionTool_Click", plan, toolNew);
+                Call(PlugIn.PlugIn.GetType(), null, "ConstructionTool_Click", plan, ToolGuid("ToolNew"));
 
                 Assert.Equal(views + 1, doc.Views.Count);
                 BFoil foil = (BFoil)doc.Views[doc.Views.Count - 1].ViewMap.ViewFoil;
@@ -82,6 +99,44 @@ namespace Brivelin.PlugIns.OpeningConstruction.Tests
                 Assert.Equal(1, objects.Count(n => n == "RasterObject"));
                 Assert.Equal(1, objects.Count(n => n == "FrameObject"));
                 Assert.DoesNotContain("CasementObject", objects);
+            });
+        }
+
+        /// <summary>Casement, rectangle: in the new construction view (a raster of three by three fields of 1 m) the
+        /// user's mouse comes over the view and two raster nodes are picked; a casement is placed over the fields
+        /// between them, and the tool stays for the next casement.</summary>
+        [Fact]
+        public void TheCasementToolPlacesACasementOverThePickedFields()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = StartTool(window, "ToolCasementRectangular", "CasementTools");
+                BFoil foil = (BFoil)view.ViewMap.ViewFoil;
+                ProgramWindow.Point(2, 1);
+                ProgramWindow.Point(0, 0);
+
+                object casementObject = foil.BaseObjectList.Cast<object>().Single(o => o.GetType().Name == "CasementObject");
+                Casement casement = (Casement)casementObject.GetType().GetProperty("Casement").GetValue(casementObject);
+                Assert.Equal(new[] { 0, 0, 2, 1 }, new[] { casement.NodeLeftBottom.NodeX, casement.NodeLeftBottom.NodeY,
+                    casement.NodeRightTop.NodeX, casement.NodeRightTop.NodeY });
+                Assert.Equal("CasementTool", view.Document.ToolStack.Peek().GetType().Name);
+            });
+        }
+
+        /// <summary>Element, mullion: in the new construction view two raster nodes one above the other are picked; a
+        /// mullion of the frame is placed between them.</summary>
+        [Fact]
+        public void TheElementToolPlacesAMullionBetweenThePickedNodes()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = StartTool(window, "ToolElementMullion", "ElementTools");
+                ProgramWindow.Point(1, 0);
+                ProgramWindow.Point(1, 3);
+
+                object elementObject = ((BFoil)view.ViewMap.ViewFoil).BaseObjectList.Cast<object>().Single(o => o.GetType().Name == "ElementObject");
+                ElementFrame mullion = Assert.IsType<ElementFrameMullion>(elementObject.GetType().GetProperty("Element").GetValue(elementObject));
+                Assert.Equal(new[] { 1, 0, 1, 3 }, new[] { mullion.Node1.NodeX, mullion.Node1.NodeY, mullion.Node2.NodeX, mullion.Node2.NodeY });
             });
         }
 
