@@ -165,8 +165,3 @@ namespace Torvolio.Plugins.Terrain
         }
     }
 }
-
-namespace NineRays.Decompiler
-{
-    class NotDecompile : Attribute { }
-}

@@ -808,13 +808,6 @@ namespace DortaRo.Common.Tools.Roof
   #endregion
 }
 
-namespace NineRays.Decompiler
-{
-class NotDecompile : System.Attribute
-{
-}
-}
-
 namespace DortaRo
 {
   public enum DortaRoEventDescription
