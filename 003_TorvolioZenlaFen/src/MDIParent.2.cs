@@ -117,20 +117,20 @@ namespace Torvolio.ZenlaFen
                     parentToolData.SubOrHowTools.Add(toolData);
                     // A menu parent gets a real toolbar tool, keyed by the new tool's GUID string.
                     // Other tool types are ignored without any error.
-                    if (parentToolData.ToolType == ToolsData.TypeOfTool.Menu)
+                    if (IsMenu(parentToolData.ToolType))
                     {
                         // adding a sub-tool to an existing menu
                         ToolBase menuTool = mainToolbar2.Tools[parentToolID.ToString()];
                         ToolBase subTool;
-                        if (toolData.ToolType == ToolsData.TypeOfTool.StateButton)
+                        if (IsStateButton(toolData.ToolType))
                         {
                             subTool = new StateButtonTool(toolData.ToolID.ToString());
                         }
-                        else if (toolData.ToolType == ToolsData.TypeOfTool.Button)
+                        else if (IsButton(toolData.ToolType))
                         {
                             subTool = new ButtonTool(toolData.ToolID.ToString());
                         }
-                        else if (toolData.ToolType == ToolsData.TypeOfTool.Menu)
+                        else if (IsMenu(toolData.ToolType))
                         {
                             subTool = new PopupMenuTool(toolData.ToolID.ToString());
                         }
@@ -162,7 +162,7 @@ namespace Torvolio.ZenlaFen
                     }
 
                     // add ribbon button also to the parent's ribbon group, if parent is a popup menu
-                    if (parentToolData.RibbonToolType == ToolsData.TypeOfTool.Menu)
+                    if (IsMenu(parentToolData.RibbonToolType))
                     {
                         // The tab key is only read when a ribbon is given, so the tab from
                         // GetRibbonTab is not used for ApplicationRibbonTabs.None. Ribbon copies

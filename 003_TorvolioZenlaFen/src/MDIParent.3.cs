@@ -483,7 +483,7 @@ namespace Torvolio.ZenlaFen
       // caption are not updated.
       if (!this.toolbarsManager.Tools.Exists(tool.ToolID.ToString()))
       {
-        if (tool.RibbonToolType == ToolsData.TypeOfTool.PushButton)
+        if (IsButton(tool.RibbonToolType))
           p_tool        = new Infragistics.Win.UltraWinToolbars.ButtonTool(tool.ToolID.ToString());
         else
           p_tool        = new Infragistics.Win.UltraWinToolbars.PopupMenuTool(tool.ToolID.ToString());
@@ -515,7 +515,7 @@ namespace Torvolio.ZenlaFen
             for (int i = 0; i < tool.SubOrHowTools.Count; i++)
             {
               var p_sub   = tool.SubOrHowTools[i];
-              if (p_sub.RibbonToolType != ToolsData.TypeOfTool.PopupMenu)
+              if (!IsMenu(p_sub.RibbonToolType))
                 continue;
 
               var p_popupMenu         = new Infragistics.Win.UltraWinToolbars.PopupMenuTool(p_sub.ToolID.ToString());
@@ -550,7 +550,7 @@ namespace Torvolio.ZenlaFen
           {
             // These were attached above as nested popups. Skipping them keeps them from appearing
             // twice.
-            if (createSubMenu && (tool.SubOrHowTools[i].RibbonToolType == ToolsData.TypeOfTool.PopupMenu))
+            if (createSubMenu && IsMenu(tool.SubOrHowTools[i].RibbonToolType))
               continue;
 
             // Unregistered sub tools are skipped without notice.
@@ -585,7 +585,7 @@ namespace Torvolio.ZenlaFen
       if (p_popupTool == null)
         return;
 
-      if (tool.RibbonToolType == ToolsData.TypeOfTool.PushButton)
+      if (IsButton(tool.RibbonToolType))
         return;
 
       var p_popupMenu = new Infragistics.Win.UltraWinToolbars.PopupMenuTool(tool.ToolID.ToString());

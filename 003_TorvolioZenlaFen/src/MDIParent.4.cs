@@ -75,7 +75,7 @@ namespace Torvolio.ZenlaFen
           // Images after index 0 are appended depth-first (each entry, then its children, then
           // theirs), the same order in which AddPopupSubTools consumes them from index 1 onward.
           // Entries below the third level get no image here and receive a null image there.
-          if (toolsData.ToolType == ToolsData.TypeOfTool.PopupMenu)
+          if (IsMenu(toolsData.ToolType))
           {
             if (toolsData.SubOrHowTools != null && toolbarToolsData.ToolbarToolsImageList != null)
             {
@@ -217,17 +217,17 @@ namespace Torvolio.ZenlaFen
         ToolBase newTool = null;
         Appearance toolImage = new Appearance();
         ToolBase toolToolbarAdded;
-        if (toolDescriptor.ToolType == ToolsData.TypeOfTool.StateButton)
+        if (IsStateButton(toolDescriptor.ToolType))
         {
           // The GUID string becomes the tool key. ToolbarRemoveTool and ToolbarEnableTool look
           // tools up by this same string.
           newTool = new StateButtonTool(toolDescriptor.ToolID.ToString());
         } //else if
-        else if (toolDescriptor.ToolType == ToolsData.TypeOfTool.Button)
+        else if (IsButton(toolDescriptor.ToolType))
         {
           newTool = new ButtonTool(toolDescriptor.ToolID.ToString());
         } //else if
-        else if (toolDescriptor.ToolType == ToolsData.TypeOfTool.PopupMenu) //Sonderfall mit Untermenu
+        else if (IsMenu(toolDescriptor.ToolType)) //Sonderfall mit Untermenu
         {
           newTool = new PopupMenuTool(toolDescriptor.ToolID.ToString());
           // Index 0 belongs to the menu itself, so submenu images start at 1.
@@ -460,7 +460,7 @@ namespace Torvolio.ZenlaFen
           // Wenn es sich nicht um das "endgültige" Untermenu handelt, dann handelt es sich um ein PopUpMenu
           if (td.SubOrHowTools != null && td.SubOrHowTools.Count > 0)
             tb = new PopupMenuTool(td.ToolID.ToString());
-          else if (td.ToolType == ToolsData.TypeOfTool.CustomContainer)
+          else if (td.ToolType == ToolsData.TypeOfTool.PopupControlContainerTool)
           {
             tb = new PopupControlContainerTool(td.ToolID.ToString());
             tb.Control = td.ContainerControl;

@@ -21,7 +21,7 @@ namespace Torvolio.ZenlaFen
         {
             ToolBase tool;
             Appearance appearance = new Appearance();
-            if (toolsData.ToolType == ToolsData.TypeOfTool.StateButton || toolsData.ToolType == ToolsData.TypeOfTool.SpecializedTool)
+            if (IsStateButton(toolsData.ToolType))
                 tool = new StateButtonTool(toolsData.ToolID.ToString());
             else if (IsPushButton(toolsData.ToolType))
                 tool = new ButtonTool(toolsData.ToolID.ToString());
@@ -110,7 +110,7 @@ namespace Torvolio.ZenlaFen
                     // under several popups with one shared state.
                     if (!toolbarsManager.Tools.Exists(dataTool.ToolID.ToString()))
                     {
-                        if (dataTool.ToolType == ToolsData.TypeOfTool.StateButton || dataTool.ToolType == ToolsData.TypeOfTool.SpecializedTool)
+                        if (IsStateButton(dataTool.ToolType))
                             childTool = new StateButtonTool(dataTool.ToolID.ToString());
                         else if (IsPushButton(dataTool.ToolType))
                             childTool = new ButtonTool(dataTool.ToolID.ToString());
@@ -160,21 +160,89 @@ namespace Torvolio.ZenlaFen
 
 
         /// <summary>
-        /// The kinds the window shows as a push button: Button, and the plain Tool, Simple and SimpleTool
+        /// The kinds the window shows as a state button: StateButton, and the plug-ins' kinds of tools that place
+        /// objects, wait for clicks in the view or toggle (the Brivelin window makes a state button of its
+        /// ToggleSingle): SpecializedTool, ToggleSingle, ToggleButton, StateObject, BaseObject, MouseClick,
+        /// TYPE_2, DropDownItem and SubAndHowTools (the stair's object tool with its how tools, as SpecializedTool).
+        /// </summary>
+        private static bool IsStateButton(ToolsData.TypeOfTool kind)
+        {
+            switch (kind)
+            {
+                case ToolsData.TypeOfTool.StateButton:
+                case ToolsData.TypeOfTool.SpecializedTool:
+                case ToolsData.TypeOfTool.ToggleSingle:
+                case ToolsData.TypeOfTool.ToggleButton:
+                case ToolsData.TypeOfTool.StateObject:
+                case ToolsData.TypeOfTool.BaseObject:
+                case ToolsData.TypeOfTool.MouseClick:
+                case ToolsData.TypeOfTool.TYPE_2:
+                case ToolsData.TypeOfTool.DropDownItem:
+                case ToolsData.TypeOfTool.SubAndHowTools:
+                    return true;
+                default:
+                    return false;
+            }
+        }
+
+        /// <summary>
+        /// The kinds the window's toolbars and menus make a ButtonTool of: Button, the core's PushButton, and the
+        /// plug-ins' kinds of tools that act at once: CommandButton, Immediate, PostFused and TYPE_1.
+        /// </summary>
+        private static bool IsButton(ToolsData.TypeOfTool kind)
+        {
+            switch (kind)
+            {
+                case ToolsData.TypeOfTool.Button:
+                case ToolsData.TypeOfTool.PushButton:
+                case ToolsData.TypeOfTool.CommandButton:
+                case ToolsData.TypeOfTool.Immediate:
+                case ToolsData.TypeOfTool.PostFused:
+                case ToolsData.TypeOfTool.TYPE_1:
+                    return true;
+                default:
+                    return false;
+            }
+        }
+
+        /// <summary>
+        /// The kinds the window shows as a push button: the button kinds, and the plain Tool, Simple and SimpleTool
         /// of the Brivelin window (its Command and Simple make a ButtonTool).
         /// </summary>
         private static bool IsPushButton(ToolsData.TypeOfTool kind)
         {
-            return kind == ToolsData.TypeOfTool.Button || kind == ToolsData.TypeOfTool.Tool || kind == ToolsData.TypeOfTool.Simple || kind == ToolsData.TypeOfTool.SimpleTool;
+            return IsButton(kind) || kind == ToolsData.TypeOfTool.Tool || kind == ToolsData.TypeOfTool.Simple || kind == ToolsData.TypeOfTool.SimpleTool;
         }
 
         /// <summary>
-        /// The kinds the window shows as a popup menu of their sub tools: PopUpMenu, and the category tool
+        /// The kinds the window's toolbars and menus make a menu of their sub tools: PopUpMenu, and the plug-ins'
+        /// kinds of tools holding sub tools: SubTool, Sub, TYPE_0, CategoryTool, CategoryRelated and its ribbon kind
+        /// RibbonGroupRelated.
+        /// </summary>
+        private static bool IsMenu(ToolsData.TypeOfTool kind)
+        {
+            switch (kind)
+            {
+                case ToolsData.TypeOfTool.PopUpMenu:
+                case ToolsData.TypeOfTool.SubTool:
+                case ToolsData.TypeOfTool.Sub:
+                case ToolsData.TypeOfTool.TYPE_0:
+                case ToolsData.TypeOfTool.CategoryTool:
+                case ToolsData.TypeOfTool.CategoryRelated:
+                case ToolsData.TypeOfTool.RibbonGroupRelated:
+                    return true;
+                default:
+                    return false;
+            }
+        }
+
+        /// <summary>
+        /// The kinds the window shows as a popup menu of their sub tools: the menu kinds, and the category tool
         /// SimpleToolObject.
         /// </summary>
         private static bool IsPopUpMenu(ToolsData.TypeOfTool kind)
         {
-            return kind == ToolsData.TypeOfTool.PopUpMenu || kind == ToolsData.TypeOfTool.SimpleToolObject;
+            return IsMenu(kind) || kind == ToolsData.TypeOfTool.SimpleToolObject;
         }
 
 
@@ -314,7 +382,7 @@ namespace Torvolio.ZenlaFen
         {
             ToolBase newTool;
             Appearance appearance = new Appearance();
-            if (toolsData.ToolType == ToolsData.TypeOfTool.StateButton || toolsData.ToolType == ToolsData.TypeOfTool.SpecializedTool)
+            if (IsStateButton(toolsData.ToolType))
                 newTool = new StateButtonTool(toolsData.ToolID.ToString());
             else if (IsPushButton(toolsData.ToolType))
                 newTool = new ButtonTool(toolsData.ToolID.ToString());

@@ -160,7 +160,7 @@ namespace Torvolio.ZenlaFen
                                         this.ShowRightClickError(toolData, category);
                                     return;
                                 }
-                                else if (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool || toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.SimpleToolObject)
+                                else if (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.Category || IsPopUpMenu(toolData.ToolType))
                                 {
                                     // The checked state button inside the category popup is the
                                     // selected sub-tool. A category tool that is not a popup
@@ -503,7 +503,7 @@ namespace Torvolio.ZenlaFen
                     {
                         // A Category tool clicked under its bare guid key is treated as a click on
                         // its selected sub-tool.
-                        if (null == subToolData && (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool || toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.SimpleToolObject)
+                        if (null == subToolData && (toolData.ToolType == Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.Category || IsPopUpMenu(toolData.ToolType))
                             && toolData.ToolID.ToString() == clickedTool.Key && null != toolData.SubOrHowTools)
                         {
                             // If no child button is checked, the lookup below uses Guid.Empty.

@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             var noteToolData = new ToolsData( ResourceHelper.GetGuid( "StairConObject" ) );
             noteToolData.ToolName = ResourceHelper.GetString( "StairConObject" );
-            noteToolData.ToolType = ToolsData.TypeOfTool.Menu;
+            noteToolData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
             noteToolData.ToolImageIndex = StairConstructionImageIndex;
             noteToolData.ToolTipText = noteToolData.ToolName;
             // Ties the tool to the stair type with the same index 0 that the properties object
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             // First create
             var firstSubOrHowElementData = new ToolsData( ResourceHelper.GetGuid( "StairConObjectHow1" ) );
-            firstSubOrHowElementData.ToolType = ToolsData.TypeOfTool.ButtonWithState;
+            firstSubOrHowElementData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
             firstSubOrHowElementData.ToolName = ResourceHelper.GetString( "StairConObjectHow1" );
             firstSubOrHowElementData.ToolTipText = firstSubOrHowElementData.ToolName;
             firstSubOrHowElementData.ToolImageIndex = StairConstructionIcoImageIndex;
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             // Second create
             var StairConstructionTool2HowElementData = new ToolsData( ResourceHelper.GetGuid( "StairConObjectHow2" ) );
-            StairConstructionTool2HowElementData.ToolType = ToolsData.TypeOfTool.ButtonWithState;
+            StairConstructionTool2HowElementData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
             StairConstructionTool2HowElementData.ToolName = ResourceHelper.GetString( "StairConObjectHow2" );
             StairConstructionTool2HowElementData.ToolTipText = StairConstructionTool2HowElementData.ToolName;
             StairConstructionTool2HowElementData.ToolImageIndex = StairConstructionPolyhoIcoImageIndex;
@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
             // Third create
             var StairConstructionTool3HowElementData = new ToolsData( ResourceHelper.GetGuid( "StairConObjectHow3" ) );
-            StairConstructionTool3HowElementData.ToolType = ToolsData.TypeOfTool.ButtonWithState;
+            StairConstructionTool3HowElementData.ToolType = ToolsData.TypeOfTool.SubAndHowTools;
             StairConstructionTool3HowElementData.ToolName = ResourceHelper.GetString( "StairConObjectHow3" );
             StairConstructionTool3HowElementData.ToolTipText = StairConstructionTool3HowElementData.ToolName;
             StairConstructionTool3HowElementData.ToolImageIndex = StairConstructionLPodmassIcoImageIndex;

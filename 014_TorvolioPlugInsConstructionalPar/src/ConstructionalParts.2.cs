@@ -379,7 +379,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             toolsData = new ToolsData(ResourceHelper.GetGuid("CeilingOnOff"));
             toolsData.ToolName = Resources.Strings.strCeilingOnOff;
             // StateObject makes this a toggle button rather than a one-shot command.
-            toolsData.ToolType = ToolsData.TypeOfTool.StateButton;
+            toolsData.ToolType = ToolsData.TypeOfTool.StateObject;
             toolsData.ToolImageIndex = imgCeilingOnOff;
             // No tooltip text is set, and only the image is shown.
             toolsData.ToolTipText = "";

@@ -134,7 +134,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolsData.CategoryTools = new ToolsDataList();
 			ToolsData toolsData2 = new ToolsData(ResourceHelper.GetGuid("mt_RoofInsert"));
 			toolsData2.ToolName = ResourceHelper.GetString("strRoofInsert");
-			toolsData2.ToolType = ToolsData.TypeOfTool.SubTool;
+			toolsData2.ToolType = ToolsData.TypeOfTool.Sub;
 			toolsData2.ToolImageIndex = RoofConstruction.i_insertRoofShape;
 			toolsData2.ToolTipText = toolsData2.ToolName;
 			toolsData2.SubOrHowTools = new ToolsDataList();
@@ -185,7 +185,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolsData3.SubOrHowTools.Add(toolsData8);
 			ToolsData toolsData9 = new ToolsData(ResourceHelper.GetGuid("Dormers"));
 			toolsData9.ToolName = ResourceHelper.GetString("Dormers");
-			toolsData9.ToolType = ToolsData.TypeOfTool.SubTool;
+			toolsData9.ToolType = ToolsData.TypeOfTool.Sub;
 			toolsData9.ToolImageIndex = RoofConstruction.i_Dormer;
 			toolsData9.ToolTipText = toolsData9.ToolName;
 			toolsData9.SubOrHowTools = new ToolsDataList();
@@ -316,7 +316,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolbarToolsData.ToolbarTools = new ToolsDataList(1);
 			ToolsData toolsData26 = new ToolsData(ResourceHelper.GetGuid("CladdingOnOff"));
 			toolsData26.ToolName = ResourceHelper.GetString("strCladdingOnOff");
-			toolsData26.ToolType = ToolsData.TypeOfTool.ToggleSingle;
+			toolsData26.ToolType = ToolsData.TypeOfTool.ToggleButton;
 			toolsData26.ToolImageIndex = RoofConstruction.i_CladdingOnOff;
 			toolsData26.ToolTipText = toolsData26.ToolName;
 			toolsData26.DisplayStyle = ToolsData.ToolStyle.ImageOnly;

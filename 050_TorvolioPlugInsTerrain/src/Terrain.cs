@@ -181,7 +181,7 @@ namespace Torvolio.Plugins.Terrain
 			formingTools.ToolName = ResourceHelper.GetString("TerrainForm");
 			// Menu group: it only holds sub-tools and has no click handler of its own. The
 			// forming tools are attached to it below.
-			formingTools.ToolType = ToolsData.TypeOfTool.Menu;
+			formingTools.ToolType = ToolsData.TypeOfTool.TYPE_0;
 			formingTools.ToolImageIndex = this.img_idxFormHill;
 			formingTools.SubOrHowTools = new ToolsDataList();
 			formingTools.RibbonGroup = TerrainRibbonGroups.RibbonGroup1;
@@ -323,7 +323,7 @@ namespace Torvolio.Plugins.Terrain
 			elementsTools.ToolName = ResourceHelper.GetString("TerrainElements");
 			// A second Menu group for garden elements. It has a tooltip, which the forming group
 			// does not set.
-			elementsTools.ToolType = ToolsData.TypeOfTool.Menu;
+			elementsTools.ToolType = ToolsData.TypeOfTool.TYPE_0;
 			elementsTools.ToolImageIndex = this.img_idxElementsBed;
 			elementsTools.ToolTipText = elementsTools.ToolName;
 			elementsTools.SubOrHowTools = new ToolsDataList();
@@ -607,7 +607,7 @@ namespace Torvolio.Plugins.Terrain
 			northArrowTools.ToolName = Strings.strNorthArrow;
 			// ButtonWithoutState in the category with RibbonToolType TYPE_2 on the ribbon. This is a
 			// single-action button that has a click handler and no sub-tools.
-			northArrowTools.ToolType = ToolsData.TypeOfTool.ButtonWithoutState;
+			northArrowTools.ToolType = ToolsData.TypeOfTool.TYPE_1;
 			northArrowTools.ToolImageIndex = this.img_idxNorthArrow;
 			northArrowTools.ToolTipText = northArrowTools.ToolName;
 			northArrowTools.RibbonGroup = TerrainRibbonGroups.RibbonGroup6;
@@ -620,7 +620,7 @@ namespace Torvolio.Plugins.Terrain
 			//
 			ToolsData excavationTools = new ToolsData(ResourceHelper.GetGuid("TerrainVolume"));
 			excavationTools.ToolName = Strings.strTerrainVolume;
-			excavationTools.ToolType = ToolsData.TypeOfTool.ButtonWithoutState;
+			excavationTools.ToolType = ToolsData.TypeOfTool.TYPE_1;
 			excavationTools.RibbonToolType = ToolsData.TypeOfTool.TYPE_2;
 			excavationTools.ToolImageIndex = this.img_idxExcavation;
 			excavationTools.SubOrHowTools = new ToolsDataList();

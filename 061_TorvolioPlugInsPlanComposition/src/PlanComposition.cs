@@ -191,8 +191,8 @@ namespace Torvolio.PlugIns.PlanComposition
 			tt.ToolName = ResourceHelper.GetString("strPlanChildDeleteTool");
 			// Unlike the other tools, the delete tool is PostFused rather than Immediate, both as
 			// a tool and on the ribbon.
-			tt.ToolType = ToolsData.TypeOfTool.CommandButton;
-			tt.RibbonToolType = ToolsData.TypeOfTool.CommandButton;
+			tt.ToolType = ToolsData.TypeOfTool.PostFused;
+			tt.RibbonToolType = ToolsData.TypeOfTool.PostFused;
 			tt.ToolImageIndex = indexOfPlanChildDeleteTool;
 			tt.ToolTipText = tt.ToolName;
 			tt.SubOrHowTools = new ToolsDataList();

@@ -18,48 +18,51 @@ namespace Torvolio.CyCore.PlugIn
 		public enum TypeOfTool
 		{
 			Button = 1,
-			// the core's name of a push button (its select, delete, close-views and new-view tools); the window builds Button
-			PushButton = Button,
+			// the core's push button (its select, delete, close-views and new-view tools)
+			PushButton = 2,
 			StateButton = 3,
-			// a push button under the older windows' names (their Command/ButtonWithoutState make a ButtonTool)
-			CommandButton = Button,
+			// the thermal bridge plug-in's tools
+			CommandButton = 4,
+			// the same kinds under the names of 075's window pieces: its AddPlugInTool makes a state button of
+			// ButtonWithState, a push button of ButtonWithoutState and a popup of Menu where 003's AddRibbonTool
+			// names StateButton, Button and PopUpMenu
 			ButtonWithState = StateButton,
 			ButtonWithoutState = Button,
-			// a toggle of a toolbar (on/off): a state button of the window
-			ToggleSingle = StateButton,
+			// a toggle of a toolbar (on/off): the Brivelin window makes a state button of it
+			ToggleSingle = 5,
 			Popup = 9,
-			// one kind under the names its callers give it (the window reads Menu, PopupMenu and PopUpMenu alike)
+			// one kind under two spellings: 003's window reads PopupMenu and PopUpMenu for the same case
 			PopupMenu = PopUpMenu,
 			PopUpMenu = 11,
 			Menu = PopUpMenu,
 			MenuWithSubTools = 13,
 			Submenu,
-			// a tool holding sub tools (the roof plug-in's roof and dormer menus): a popup menu
-			SubTool = PopUpMenu,
+			// a tool holding sub tools (the surface editor's and the Brivelin constructional parts' tools)
+			SubTool = 15,
 			DropDown = 16,
-			// the items of a category tool: the window looks for the checked state button among them
-			DropDownItem = StateButton,
+			// the converter plug-in's items of a category tool
+			DropDownItem = 17,
 			HowButton = 18,
 			CustomContainer,
 			AssignedToMenu,
-			// a popup menu whose checked state button is its selected sub tool
-			CategoryTool = PopUpMenu,
+			// a category tool of the Brivelin constructional parts
+			CategoryTool = 21,
 			// a tool placing an object of a base object type, or one of its kinds or how tools (the constructional
-			// parts' tools, SubTool in its Brivelin twin): a state button, its checked state the chosen kind and how
+			// parts' tools, SubTool in its Brivelin twin)
 			SpecializedTool = 22,
-			// a tool that places an object of a base object type, and its how tools: a state button
-			BaseObject = StateButton,
-			// a tool that acts at once when clicked: a push button
-			Immediate = Button,
+			// the roof plug-in's object and how tools
+			BaseObject = 23,
+			// the plan composition plug-in's tools that act at once when clicked
+			Immediate = 24,
 			Locking = 25,
 			NonLocking,
-			// a tool that waits for clicks in the view: a state button of the window
-			MouseClick = StateButton,
+			// the 2D graphics plug-in's tools that wait for clicks in the view
+			MouseClick = 27,
 			// a category tool whose kinds are chosen in its popup (the constructional parts' wall, ceiling,
-			// window... tools, CategoryTool in its Brivelin twin): a popup menu handled as CategoryTool
+			// window... tools, CategoryTool in its Brivelin twin)
 			SimpleToolObject = 28,
-			// the terrain plug-in's object and how tools (they start drawing tools): a state button
-			TYPE_2 = StateButton,
+			// the terrain plug-in's object and how tools (they start drawing tools)
+			TYPE_2 = 29,
 			/// <summary>A tool that starts tools only (it takes its right click itself).</summary>
 			ToolsOnly = 30,
 			/// <summary>A tool that opens a form only (it takes its right click itself).</summary>
@@ -72,7 +75,30 @@ namespace Torvolio.CyCore.PlugIn
 			/// <summary>The C1 assistant's project tools: a push button.</summary>
 			SimpleTool,
 			/// <summary>The solar plug-in's ribbon menu of hole tools (handed to RibbonToolAddPopupMenu).</summary>
-			Exclusive
+			Exclusive,
+			/// <summary>The terrain plug-in's menus of forming and element tools.</summary>
+			TYPE_0,
+			/// <summary>The terrain plug-in's north arrow and excavation tools.</summary>
+			TYPE_1,
+			/// <summary>The stair plug-in's object tool and its how tools.</summary>
+			SubAndHowTools,
+			/// <summary>The roof plug-in's toggle tool.</summary>
+			ToggleButton,
+			/// <summary>The constructional parts' state tool.</summary>
+			StateObject,
+			/// <summary>The roof plug-in's menus of roof and dormer tools.</summary>
+			Sub,
+			/// <summary>The plan composition plug-in's tool of fused plans.</summary>
+			PostFused,
+			/// <summary>A popup holding a control: 003's window makes a PopupControlContainerTool of it where 075's
+			/// (MDIParent.5.cs, the same statement) names CustomContainer.</summary>
+			PopupControlContainerTool = CustomContainer,
+			/// <summary>A category tool whose checked state button is its selected sub tool (003 MDIParent.8.cs).</summary>
+			Category = 45,
+			/// <summary>The converter plug-in's category tools.</summary>
+			CategoryRelated,
+			/// <summary>The converter plug-in's ribbon kind of its category tools.</summary>
+			RibbonGroupRelated
 		}
 
 		/// <summary>

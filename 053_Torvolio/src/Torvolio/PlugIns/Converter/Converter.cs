@@ -136,10 +136,10 @@ namespace Torvolio.PlugIns.Converter
 			// Tool 1
 			ToolsData td = new ToolsData(ResourceHelper.GetGuid("Folder"));
 			td.ToolName                   = ResourceHelper.GetString("strExplore");
-			td.ToolType           = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
+			td.ToolType           = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryRelated;
 			td.ToolImageIndex             = _folderImgraw;
 			td.ToolTipText                = td.ToolName;
-			td.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
+			td.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.RibbonGroupRelated;
 			td.SubOrHowTools              = new ToolsDataList();
 			ctd.CategoryTools.Add(td);
 			{
@@ -156,10 +156,10 @@ namespace Torvolio.PlugIns.Converter
 			// Tool 2
 			ToolsData td_texMat = new ToolsData(ResourceHelper.GetGuid("Replacement"));
 			td_texMat.ToolName       = ResourceHelper.GetString("strReplacement");
-			td_texMat.ToolType       = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
+			td_texMat.ToolType       = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryRelated;
 			td_texMat.ToolImageIndex = replacementImg;
 			td_texMat.ToolTipText    = td_texMat.ToolName;
-			td_texMat.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.CategoryTool;
+			td_texMat.RibbonToolType = Torvolio.CyCore.PlugIn.ToolsData.TypeOfTool.RibbonGroupRelated;
 			td_texMat.SubOrHowTools  = new ToolsDataList();
 			ctd.CategoryTools.Add(td_texMat);
 			{
