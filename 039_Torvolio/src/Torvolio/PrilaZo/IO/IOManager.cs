@@ -167,12 +167,12 @@ namespace Torvolio.PrilaZo.IO
             {
                 if (ioRegistry[id].IsSupportedFileType(fileName))
                 {
-                    if (id < (int)CyFileType.Custom && id != (int)CyFileType.Any && Enum.IsDefined(typeof(CyFileType), id))
+                    if (id != (int)CyFileType.Custom && id != (int)CyFileType.Any && Enum.IsDefined(typeof(CyFileType), id))
                     {
                         return (CyFileType)id;
                     }
 
-                    custom |= id > (int)CyFileType.Custom;
+                    custom |= !Enum.IsDefined(typeof(CyFileType), id);
                 }
             }
 
@@ -311,7 +311,7 @@ namespace Torvolio.PrilaZo.IO
         /// <summary>The name a file type is stored under: its <see cref="CyFileType"/> name, or "Custom" and its ID.</summary>
         private static string GetRegisterKey(int fileTypeID)
         {
-            if (fileTypeID <= (int)CyFileType.Custom && Enum.IsDefined(typeof(CyFileType), fileTypeID))
+            if (Enum.IsDefined(typeof(CyFileType), fileTypeID))
             {
                 return ((CyFileType)fileTypeID).ToString();
             }

@@ -6,7 +6,7 @@ namespace Torvolio.PrilaZo.IO
     /// <summary>
     /// The registers of all file types (<see cref="IOManager.IORegistry"/>). A built-in type is
     /// kept under the number of its <see cref="CyFileType"/>; a type added by <see cref="Add"/>
-    /// gets the next free number above <see cref="CyFileType.Custom"/>, its custom file type ID.
+    /// gets the next free number above the numbers of <see cref="CyFileType"/>, its custom file type ID.
     /// </summary>
     public class IORegisterCollection : IEnumerable<IORegister>
     {
@@ -96,6 +96,6 @@ namespace Torvolio.PrilaZo.IO
 
         private readonly Dictionary<int, IORegister> registers = new Dictionary<int, IORegister>();
         private readonly List<int> order = new List<int>();
-        private int nextCustomID = (int)CyFileType.Custom + 1;
+        private int nextCustomID = System.Linq.Enumerable.Max((int[])System.Enum.GetValues(typeof(CyFileType))) + 1;
     }
 }
