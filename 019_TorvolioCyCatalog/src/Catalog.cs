@@ -2699,7 +2699,7 @@ namespace Torvolio.CyCatalog
     /// </summary>
     private void OpenFile()
     {
-      CyFileType fileType = CyFileType.Unknown;
+      CyFileType fileType = CyFileType.cyUnknown;
       switch ( currentCategoryType )
       {
         case CatalogCategoryType.Objects:

@@ -747,7 +747,7 @@ namespace Torvolio.CyGUI.Controls.CatalogTreeView
         private string companyLink;
         private string companyLinkText;
         private byte[] pdfData;
-        private Torvolio.PrilaZo.IO.CyFileType productType = Torvolio.PrilaZo.IO.CyFileType.Unknown;
+        private Torvolio.PrilaZo.IO.CyFileType productType = Torvolio.PrilaZo.IO.CyFileType.NoFile;
 
         public CatalogTreeNodeProduct()
         {

@@ -72,7 +72,7 @@ namespace Torvolio.CyGUI
 		/// </summary>
 		/// <seealso cref="Torvolio.CyUtil.IO.CyFileType"/>
 		public CyFileDialog()
-			: this(CyFileType.Any, -1)
+			: this(CyFileType.All, -1)
 		{	}
 		
 		/// <summary>

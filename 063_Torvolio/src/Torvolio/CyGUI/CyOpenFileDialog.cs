@@ -31,7 +31,7 @@ namespace Torvolio.CyGUI
 		/// Initializes a new instance of CyOpenFileDialog
 		/// </summary>
 		public CyOpenFileDialog()
-			: this(CyFileType.Any, -1, null, null, (FileTypeDescriptionList) null)
+			: this(CyFileType.Common, -1, null, null, (FileTypeDescriptionList) null)
 		{
 		}
 
@@ -39,7 +39,7 @@ namespace Torvolio.CyGUI
         /// Initializes a new instance of CyOpenFileDialog
         /// </summary>
         public CyOpenFileDialog(FileTypeDescriptionList fileTypeDescriptionList)
-			: this(CyFileType.Any, -1, null, IOManager.IORegistry[CyFileType.Any].Loaders, fileTypeDescriptionList)
+			: this(CyFileType.Common, -1, null, IOManager.IORegistry[CyFileType.Common].Loaders, fileTypeDescriptionList)
 		{
 		}
 

@@ -30,7 +30,7 @@ namespace Torvolio.CyGUI
 		/// Initializes a new instance of CySaveFileDialog
 		/// </summary>
 		public CySaveFileDialog()
-            : this(CyFileType.Any, -1, null, null, null)
+            : this(CyFileType.Common, -1, null, null, null)
 		{
 		}
 

@@ -52,7 +52,7 @@ namespace Torvolio.CyGUI.Controls {
 					this.textBox.Clear();
 					break;
 				case "tbbOpen":
-					CyOpenFileDialog ofd = new CyOpenFileDialog(CyFileType.Text);
+					CyOpenFileDialog ofd = new CyOpenFileDialog(CyFileType.TextFile);
 					if (ofd.ShowDialog(this) == DialogResult.OK) {
 						ITextLoader loader = ofd.ChosenLoader as ITextLoader;
 						// The chosen loader may not handle text. Then nothing is loaded and only a
@@ -66,7 +66,7 @@ namespace Torvolio.CyGUI.Controls {
 					}
 					break;
 				case "tbbSave":
-					CySaveFileDialog sfd = new CySaveFileDialog(CyFileType.Text);
+					CySaveFileDialog sfd = new CySaveFileDialog(CyFileType.TextFile);
 					if (sfd.ShowDialog(this) == DialogResult.OK) {
 						ITextWriter writer = sfd.ChosenWriter as ITextWriter;
 						// Same rule as for loading: no text writer means no file is written.

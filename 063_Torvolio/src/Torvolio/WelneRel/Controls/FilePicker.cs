@@ -39,9 +39,9 @@ namespace Torvolio.WelneRel.Controls
 
         /// <summary>
         /// Initializes a new instance of the <see cref="FilePicker"/> class
-        /// with CyFileType.Any.
+        /// with CyFileType.Undefined.
         /// </summary>
-        public FilePicker() : this(CyFileType.Any)
+        public FilePicker() : this(CyFileType.Undefined)
         {
         }
 
@@ -112,7 +112,7 @@ namespace Torvolio.WelneRel.Controls
         [Description("The 'CyFileType' to choose by this control.")]
         [Category("FilePicker")]
         [Browsable(true)]
-        [DefaultValue(CyFileType.Any)]
+        [DefaultValue(CyFileType.Undefined)]
         public CyFileType FileType
         {
             get { return this.fileType; }
