@@ -43,6 +43,32 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>Every tool of the plug-ins' categories, and every sub and how tool of them, gets a tool in the
+        /// window, whatever kind the plug-in gives it (but the solar plug-in's DropDown groups, which the window does
+        /// not make yet).</summary>
+        [Fact]
+        public void EveryCategoryToolGetsATool()
+        {
+            ProgramWindow.Run(window =>
+            {
+                UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                var categories = (System.Collections.Hashtable)typeof(MDIParent).GetField("categoriesById", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(window);
+                List<string> missing = categories.Values.OfType<CategoryToolsData>().SelectMany(c => All(c.CategoryTools))
+                    .Where(t => t.ToolType != ToolsData.TypeOfTool.DropDown && !toolbars.Tools.Exists(t.ToolID.ToString())).Select(t => t.ToolName + " (" + t.ToolType + ")").ToList();
+                Assert.Empty(missing);
+            });
+        }
+
+        static IEnumerable<ToolsData> All(ToolsDataList tools)
+        {
+            foreach (ToolsData tool in tools ?? new ToolsDataList())
+            {
+                yield return tool;
+                foreach (ToolsData sub in All(tool.SubOrHowTools))
+                    yield return sub;
+            }
+        }
+
         /// <summary>Shows a plug-in's category and clicks one of its tools (or a tool in one of its popups); returns
         /// the name of the tool that runs then.</summary>
         static string Start(MDIParent window, UltraToolbarsManager toolbars, string category, string caption)
