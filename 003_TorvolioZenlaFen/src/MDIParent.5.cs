@@ -498,6 +498,10 @@ namespace Torvolio.ZenlaFen
             var cyFileType1 = IOManager.IORegistry[CyFileType.Document];
             cyFileType1.Loaders.Add(new DocumentLoader());
             cyFileType1.Writers.Add(new DocumentWriter());
+            // the document manager opens and saves documents through the register of TORVOLIODocument
+            var torvolioDocument = IOManager.IORegistry[CyFileType.TORVOLIODocument];
+            torvolioDocument.Loaders.Add(new DocumentLoader());
+            torvolioDocument.Writers.Add(new DocumentWriter());
 
             var cyFileType2 = IOManager.IORegistry[CyFileType.Symbol];
             cyFileType2.Loaders.Add(new SymbolLoader());

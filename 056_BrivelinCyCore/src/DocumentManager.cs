@@ -487,7 +487,7 @@ namespace Torvolio.CyCore
          {
             // if the path is relative then use the
             // default path as the base
-            absFileName = IOManager.IORegistry[CyFileType.Document].DefaultPaths.GetAbsolutePath(fileName);
+            absFileName = IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.GetAbsolutePath(fileName);
          }
          else // absolute path
          {
@@ -506,7 +506,7 @@ namespace Torvolio.CyCore
 
          // go through loaders
          // try to find one that supports the given extension
-         foreach (ILoader itr in IOManager.IORegistry[CyFileType.Document].Loaders)
+         foreach (ILoader itr in IOManager.IORegistry[CyFileType.TORVOLIODocument].Loaders)
          {
             IDocumentLoader loader = itr as IDocumentLoader;
             if (loader == null)
@@ -534,7 +534,7 @@ namespace Torvolio.CyCore
          if (Application.Settings.General.UseWindowsFileDialog)
          {
             // use Windows dialog
-            IORegister reg = IOManager.IORegistry[CyFileType.Document];
+            IORegister reg = IOManager.IORegistry[CyFileType.TORVOLIODocument];
             if (mOpenFileDialog == null)
             {
                FileTypeDescription fileType = reg.LoadableFileTypes[0] as FileTypeDescription;
@@ -580,10 +580,10 @@ namespace Torvolio.CyCore
          // use own dialog
 
          // get the io register for the TORVOLIO Document type
-         IORegister reg1 = IOManager.IORegistry[CyFileType.Document];
+         IORegister reg1 = IOManager.IORegistry[CyFileType.TORVOLIODocument];
 
          // display the CyOpenFileDialog
-         CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Document, reg1.Loaders);
+         CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.TORVOLIODocument, reg1.Loaders);
          if (dlg.ShowDialog(owner) == DialogResult.OK)
          {
             // chose the loader associated with the chosen file type
@@ -666,7 +666,7 @@ namespace Torvolio.CyCore
          try
          {
             // get the io register for the TORVOLIO Document type
-            IORegister reg = IOManager.IORegistry[CyFileType.Document];
+            IORegister reg = IOManager.IORegistry[CyFileType.TORVOLIODocument];
 
             IDocumentWriter writer = reg.Writers[0] as IDocumentWriter;
 
@@ -1386,7 +1386,7 @@ namespace Torvolio.CyCore
          bool docWritten = false;
 
          // get the io register for the TORVOLIO Document type
-         IORegister reg = IOManager.IORegistry[CyFileType.Document];
+         IORegister reg = IOManager.IORegistry[CyFileType.TORVOLIODocument];
 
          IDocumentWriter writer = null;
 
@@ -1468,7 +1468,7 @@ namespace Torvolio.CyCore
             }
             else
             {
-               CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Document, reg.Writers, path);
+               CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.TORVOLIODocument, reg.Writers, path);
                if (dlg.ShowDialog(owner) == DialogResult.OK)
                {
                   // Display a cancel-able event!

@@ -677,6 +677,7 @@ namespace Torvolio.PrilaZo
             // Projects, patterns and report templates are registered without a display name and as
             // user-defined locations. The Catalog entries carry localized names.
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
+            IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogGraphics2D"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjectGroups"), PathLocation.Catalog); 
             IOManager.IORegistry[CyFileType.Pattern].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathPatterns", "Patterns"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
@@ -1100,6 +1101,7 @@ namespace Torvolio.PrilaZo
             if (string.IsNullOrEmpty(documentPath))
                 documentPath = ResourceHelper.GetString("strDefaultProjectsPath");
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.UserPath = Path.Combine(appFilesDir, documentPath);
+            IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.UserPath = Path.Combine(appFilesDir, documentPath);
 
             // Objects
             string objectsPath = ConfigurationManager.AppSettings["User-ObjectsPath"];
