@@ -350,11 +350,11 @@ namespace Torvolio.ZenlaFen
          this.catalog.RootDirectory = GlobalConfig.CatalogPath;
          // Each catalog sub-folder is the default path registered for its file type, resolved
          // against the catalog root assigned just above.
-         this.catalog.ObjectsDirectory = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.TexturesDirectory = IOManager.IORegistry[CyFileType.Image].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.MaterialsDirectory = IOManager.IORegistry[CyFileType.Material].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.Graphics2DDirectory = IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
-         this.catalog.ObjectGroupsDirectory = IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.ObjectsDirectory = IOManager.IORegistry[CyFileType.CyObjectFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.TexturesDirectory = IOManager.IORegistry[CyFileType.CyTextureFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.MaterialsDirectory = IOManager.IORegistry[CyFileType.CyMaterialFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.Graphics2DDirectory = IOManager.IORegistry[CyFileType.CyGraphics2DFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
+         this.catalog.ObjectGroupsDirectory = IOManager.IORegistry[CyFileType.CyObjectGroupFile].DefaultPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);
 
          //-------------------------------
          this.catalog.AECDirectory = GlobalConfig.AECPaths.GetDefaultPathListItem().GetSubPath(GlobalConfig.CatalogPath);

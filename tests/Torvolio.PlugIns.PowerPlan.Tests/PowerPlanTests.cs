@@ -47,7 +47,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
             });
         }
 
-        /// <summary>The catalog's socket symbol (its catalog-relative name found through the symbol register, as the
+        /// <summary>The catalog's socket symbol (its catalog-relative name found through the symbol file register, as the
         /// plug-in finds it), placed on the story with the plug-in's placing tool in the 2D view, becomes a placed
         /// socket at the clicked point.</summary>
         [Fact]
@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                 Document doc = CyApp.ActiveDocument;
                 BStory story = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
                 string socket = PowerPlan.PowerItemList.Single(i => i.Name == "Socket1").File;
-                string file = IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(socket);
+                string file = IOManager.IORegistry[CyFileType.SymbolFile].DefaultPaths.GetAbsolutePath(socket);
                 Assert.NotNull(file);
 
                 // the tool the catalog starts for a symbol of the power symbols' category

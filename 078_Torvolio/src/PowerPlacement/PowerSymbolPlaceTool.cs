@@ -104,7 +104,7 @@ namespace PowerPlacement
                         powerProperties.SetPlaceSettings(powerType);
                     }
                 }
-                string resolvedSymbolPath = System.IO.Path.Combine(IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(tmpSymbol.FileName));
+                string resolvedSymbolPath = System.IO.Path.Combine(IOManager.IORegistry[CyFileType.Registered].DefaultPaths.GetAbsolutePath(tmpSymbol.FileName));
                 this.dragObject = new PowerSymbol(doc, tmpSymbol.V2DObjects, resolvedSymbolPath, powerType, null, powerProperties, powerProperties.Object3D);
             }
 

@@ -200,6 +200,9 @@ public sealed partial class AECManager
 		// Power symbols are looked up under the catalog path rather than the AEC path, in a folder
 		// named after the current UI culture.
 		iORegister8.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.None);
+		// the power plan finds its symbols' files through the registers of these file types
+		foreach (CyFileType symbolFileType in new[] { CyFileType.SymbolFile, CyFileType.SymbolFile2D, CyFileType.V2DObject, CyFileType.Registered })
+			IOManager.IORegistry[symbolFileType].DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.None);
 		iORegister8.UpdateSupportedFileTypes();
 		iORegister8.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strPowerSymbolDetailsFormat;
 		iORegister8.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strPowerSymbolUnknown;

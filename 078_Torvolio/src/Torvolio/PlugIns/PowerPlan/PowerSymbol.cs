@@ -824,7 +824,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 SymbolLoader loader = new SymbolLoader();
                 // The symbol file is resolved against the default v2d paths. A null result leaves
                 // the current geometry untouched.
-                V2DObjectList list = loader.Load(IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(props.SymbolFile));
+                V2DObjectList list = loader.Load(IOManager.IORegistry[CyFileType.V2DObject].DefaultPaths.GetAbsolutePath(props.SymbolFile));
             
                 if (list != null)
                 {

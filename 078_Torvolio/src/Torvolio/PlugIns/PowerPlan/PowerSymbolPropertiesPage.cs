@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 // symbol.
                 this.symbolParent = new PowerSymbol(symbolProperties.Parent as PowerSymbol);
                 catalogSymbol.Category = CatalogCategoryType.Graphics2D;
-                catalogSymbol.File = IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(symbolProperties.SymbolFile);
+                catalogSymbol.File = IOManager.IORegistry[CyFileType.SymbolFile2D].DefaultPaths.GetAbsolutePath(symbolProperties.SymbolFile);
 
                 catalogObject.Category = CatalogCategoryType.Objects;
                 catalogObject.File = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D);
@@ -641,7 +641,7 @@ namespace Torvolio.PlugIns.PowerPlan
 
         private void OnCatFileChanged(object sender, FileChangedEventArgs e)
         {
-            symbolProperties.SymbolFile = IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetRelativePath(e.FileName);
+            symbolProperties.SymbolFile = IOManager.IORegistry[CyFileType.SymbolFile2D].DefaultPaths.GetRelativePath(e.FileName);
             UpdatePreview(true);
             OnDialogPageChanged(this, null);
         }

@@ -1017,7 +1017,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // Path.Combine with a single element simply returns the resolved absolute symbol path.
             string text = Path.Combine(new string[1]
             {
-               IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(powerItemInfo.File)
+               IOManager.IORegistry[CyFileType.SymbolFile].DefaultPaths.GetAbsolutePath(powerItemInfo.File)
             });
             // If the symbol file is missing, nothing is added and no error is raised.
             if (!File.Exists(text))
