@@ -502,6 +502,10 @@ namespace Torvolio.ZenlaFen
             var torvolioDocument = IOManager.IORegistry[CyFileType.TORVOLIODocument];
             torvolioDocument.Loaders.Add(new DocumentLoader());
             torvolioDocument.Writers.Add(new DocumentWriter());
+            // files dropped on the window open when the register of XFLR5 reads them; the start wizard lists the
+            // projects of the register of Project
+            IOManager.IORegistry[CyFileType.XFLR5].Loaders.Add(new DocumentLoader());
+            IOManager.IORegistry[CyFileType.Project].Loaders.Add(new DocumentLoader());
 
             var cyFileType2 = IOManager.IORegistry[CyFileType.Symbol];
             cyFileType2.Loaders.Add(new SymbolLoader());

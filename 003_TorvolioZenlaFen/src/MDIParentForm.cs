@@ -117,7 +117,7 @@ namespace Torvolio.ZenlaFen
 
                     // Only the first file accepted by the document handler is opened. Any other files
                     // are ignored.
-                    if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Document].IsSupportedFileType(s))
+                    if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.XFLR5].IsSupportedFileType(s))
                     {
                         mainFileName = s;
                         break;
@@ -321,7 +321,7 @@ namespace Torvolio.ZenlaFen
             {
                 // The copy cursor is shown only for files the document handler accepts. If the lookup
                 // throws, the name is cleared, and an empty name also clears droppedFilePath.
-                if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Document].IsSupportedFileType(fileName))
+                if (IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.XFLR5].IsSupportedFileType(fileName))
                     e.Effect = DragDropEffects.Copy;
                 else
                     e.Effect = DragDropEffects.None;

@@ -678,6 +678,7 @@ namespace Torvolio.PrilaZo
             // user-defined locations. The Catalog entries carry localized names.
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
+            IOManager.IORegistry[CyFileType.Project].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogGraphics2D"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjectGroups"), PathLocation.Catalog); 
             // the window hands the catalog its folders from the registers of the catalog's file types

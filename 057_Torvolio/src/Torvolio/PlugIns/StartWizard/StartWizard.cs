@@ -350,7 +350,7 @@ namespace Torvolio.PlugIns.StartWizard
         private static void LoadPreviewImages()
         {
             StartWizard.previewImages = new Dictionary<Image, string>();
-            string pathImage = IOManager.IORegistry[CyFileType.Document].DefaultPaths.GetDefaultPath();
+            string pathImage = IOManager.IORegistry[CyFileType.Project].DefaultPaths.GetDefaultPath();
 
             string[] files = Directory.GetFiles(pathImage, "*.jpg", SearchOption.AllDirectories);
             // get list of JPG files which have a CYP file twin
@@ -378,7 +378,7 @@ namespace Torvolio.PlugIns.StartWizard
                 string projectFile = string.Empty;
                 bool fileFound = false;
 
-                foreach (IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.Document].LoadableFileTypes)
+                foreach (IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.Project].LoadableFileTypes)
                 {
                     foreach (string extension in fileTypeDescription.Extensions)
                     {
