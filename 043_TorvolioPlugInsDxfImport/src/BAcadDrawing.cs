@@ -84,7 +84,7 @@ public class BAcadDrawing : BSymbol, ICustomTaskProvider
     {
         // The loader is looked up by the stored file name's extension; for other file types, or
         // with no drawing properties, the base restore runs without import data.
-        var importer = IOManager.IORegistry[CyFileType.Graphics2D].FindLoaderByExtension(fileName) as AcadDrawingLoader;
+        var importer = IOManager.IORegistry[CyFileType.Import].FindLoaderByExtension(fileName) as AcadDrawingLoader;
         AcadDrawingProperties drawingProps = DrawingProps;
         if (importer != null && drawingProps != null)
         {

@@ -173,7 +173,7 @@ namespace Brivelin.PlugIns.PdfConverter
       // get import file path
       UpdateDxfImportInfo();
       PdfLoader pdfLoader = new PdfLoader();
-      CyOpenFileDialog fd = new CyOpenFileDialog(CyFileType.Graphics2D, pdfLoader);
+      CyOpenFileDialog fd = new CyOpenFileDialog(CyFileType.Import, pdfLoader);
 
       if (fd.ShowDialog(Torvolio.CyCore.Application.MDIWindow) != DialogResult.OK)
       {

@@ -673,6 +673,7 @@ namespace Torvolio.PrilaZo
             IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Scene].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
             // Projects, patterns and report templates are registered without a display name and as
             // user-defined locations. The Catalog entries carry localized names.
@@ -707,6 +708,7 @@ namespace Torvolio.PrilaZo
             // Appending database paths
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
+            IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
 
             // Local user location
@@ -1121,6 +1123,7 @@ namespace Torvolio.PrilaZo
             if (string.IsNullOrEmpty(texturePath))
                 texturePath = ResourceHelper.GetString("strDefaultImagesPath");
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.UserPath = Path.Combine(appFilesDir, texturePath);
+            IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.UserPath = Path.Combine(appFilesDir, texturePath);
 
             // Materials
             string materialsPath = ConfigurationManager.AppSettings["User-MaterialsPath"];

@@ -92,7 +92,7 @@ namespace Torvolio.CyGUI.Drawing
         private void picPreview_Click(object sender, EventArgs e)
         {
             // preset open dialog with last picked image path
-            CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Image);
+            CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.BitmapFile);
             // The chooser is preset only with a path that exists on disk. An empty, stale or
             // relative path that does not resolve from the working directory is ignored.
             if(!String.IsNullOrEmpty(pickImage.Path) && System.IO.File.Exists(pickImage.Path))
@@ -104,7 +104,7 @@ namespace Torvolio.CyGUI.Drawing
             {
                 // The path is stored relative to the default bitmap locations when GetRelativePath
                 // returns one; otherwise the absolute chosen path is kept.
-                System.String path = IOManager.IORegistry[CyFileType.Image].DefaultPaths.GetRelativePath(dlg.ChosenFile);
+                System.String path = IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.GetRelativePath(dlg.ChosenFile);
                 pickImage.Path = path != null ? path : dlg.ChosenFile;
 
                 // data will be updated through pickImage.PathChanged()
@@ -443,7 +443,7 @@ namespace Torvolio.CyGUI.Drawing
             // 
             // pickImage
             // 
-            this.pickImage.FileType = Torvolio.PrilaZo.IO.CyFileType.Image;
+            this.pickImage.FileType = Torvolio.PrilaZo.IO.CyFileType.BitmapFile;
             resources.ApplyResources(this.pickImage, "pickImage");
             this.pickImage.Name = "pickImage";
             this.pickImage.PathChanged += new System.EventHandler(this.pickImage_PathChanged);
