@@ -1224,7 +1224,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     {
       bool bBrowseCatalogObjection = sender == this.btnBrowse;
 
-      CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Object)
+      CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.ObjectsD3D)
       {
         InitialFolder = new FileSystemFolder(
           Path.GetDirectoryName(Path.Combine(GlobalConfig.CatalogPath, bBrowseCatalogObjection
@@ -1244,7 +1244,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.pvwRender.ShowAll();
       }
 
-      this.renderPostProperties.FinalFile = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(this.cfsFinalFile.File);
+      this.renderPostProperties.FinalFile = IOManager.IORegistry[CyFileType.ObjectsD3D].DefaultPaths.GetRelativePath(this.cfsFinalFile.File);
     }
   }
 }

@@ -32,6 +32,11 @@ namespace Torvolio.PrilaZo
 {
     public sealed class GlobalConfig
     {
+        // The names the program's files read the object folders under (the railings', fences' and power plan's
+        // object files): each has a register of its own with the object folders.
+        private static readonly CyFileType[] ObjectFileTypes = { CyFileType.CyAsciiFile, CyFileType.G3DFileType, CyFileType.Object3D,
+            CyFileType.InteriorObjects, CyFileType.ModelData, CyFileType.SymbolFile3D, CyFileType.SceneNode3DFile, CyFileType.ObjectsD3D };
+
         #region Const
         public const string CyViewerInteropMessage = "BrimezaCyViewerInterop";        
         public const int DefaultLCID = 1031;
@@ -669,6 +674,8 @@ namespace Torvolio.PrilaZo
 
             // Catalog
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             // the catalog's objects are its meshes and scenes (.cyg), found under these types too
             IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Scene].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
@@ -704,9 +711,13 @@ namespace Torvolio.PrilaZo
             {
                 // Exception: The first AEC will be the first search path for objects.
                 IOManager.IORegistry[CyFileType.Object].DefaultPaths.Add(m_AECPaths[0]);
+                foreach (CyFileType objectFileType in ObjectFileTypes)
+                    IOManager.IORegistry[objectFileType].DefaultPaths.Add(m_AECPaths[0]);
             }
             // Appending database paths
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
@@ -715,6 +726,8 @@ namespace Torvolio.PrilaZo
             // My files
             string localPath = GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true);
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjects"), PathLocation.LocalUserPath);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjects"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyMaterials"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyGraphics2D"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjectGroups"), PathLocation.LocalUserPath);
@@ -1117,6 +1130,8 @@ namespace Torvolio.PrilaZo
             if (string.IsNullOrEmpty(objectsPath))
                 objectsPath = ResourceHelper.GetString("strDefaultObjectsPath");
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.UserPath = Path.Combine(appFilesDir, objectsPath);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.UserPath = Path.Combine(appFilesDir, objectsPath);
 
             // Textures
             string texturePath = ConfigurationManager.AppSettings["User-ImagesPath"];

@@ -167,7 +167,7 @@ namespace Torvolio.CaltaRa.Elements
             baseSegment.SegmentLine.CopyValuesFrom(baseLine);
             if (props.UseSegmentObject3D)
             {
-                ISceneNode visu = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].
+                ISceneNode visu = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object3D].
                        DefaultPaths.GetAbsolutePath(props.ObjFile));
                 Vector3 ext = visu.GetWorldExtends();
                 
@@ -1372,9 +1372,9 @@ namespace Torvolio.CaltaRa.Elements
                 {
                     visualizationObject.Selectable = true;
 
-                    string tmpAssetName = IOManager.IORegistry[CyFileType.Object].
+                    string tmpAssetName = IOManager.IORegistry[CyFileType.Object3D].
                        DefaultPaths.GetAbsolutePath(props.ObjFile);
-                    string tmpAssetFinalName = IOManager.IORegistry[CyFileType.Object].
+                    string tmpAssetFinalName = IOManager.IORegistry[CyFileType.Object3D].
                           DefaultPaths.GetAbsolutePath(props.FinalFile);
                     ISceneNode baseVisu = SceneManager.LoadSceneNode(tmpAssetName);
                     baseVisu.Selectable = true;

@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // Selectors show absolute paths while items keep paths relative to the default catalog
             // folders of each file type.
             symbolSelector.File = IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(item.File);
-            objectSelector.File = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(item.Object3D);
+            objectSelector.File = IOManager.IORegistry[CyFileType.Object3D].DefaultPaths.GetAbsolutePath(item.Object3D);
             // Replacing the "Symbol" tag is why category is read first; from here on Tag carries
             // the item the FileChanged handlers write back to.
             symbolSelector.Tag = item;
@@ -120,7 +120,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 var item = selector.Tag as PowerItemInfo;
                 if (item != null)
                 {
-                    item.Object3D = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(e.FileName);
+                    item.Object3D = IOManager.IORegistry[CyFileType.Object3D].DefaultPaths.GetRelativePath(e.FileName);
                 }
             }
         }

@@ -463,7 +463,7 @@ namespace Torvolio.PlugIns.PowerPlan
 		{
 			// find out, which user wants to place
 			PowerItemInfo itI = PowerItemList.Find(p => p.Name == Resources.strDontTranslateFuseBox);
-			string path = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(itI.File);
+			string path = IOManager.IORegistry[CyFileType.InteriorObjects].DefaultPaths.GetAbsolutePath(itI.File);
 			Tool tool = new PowerSymbolPlaceTool(new BMeshObject(view.Document, path), view.Document, view.ActiveFoil, "", Tool.ExclusiveMode.Exclusive);
 			view.Document.ToolStack.Push(tool, true);
 		}

@@ -868,17 +868,17 @@ namespace Torvolio.PlugIns.PowerPlan
                 V2DBoundingBox bounds = V2DObjects.GetBoundingBox();
                 
                 // load item and center bounding box around root node:
-                node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(powerProps.Object3D));
+                node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.ModelData].DefaultPaths.GetAbsolutePath(powerProps.Object3D));
 
                 // If the stored path fails, it is retried in relative form. On success the
                 // relative path is saved, so later loads succeed directly.
                 if (node == null)
                 {
-                    string triedRelative = IOManager.IORegistry[CyFileType.Object].DefaultPaths
+                    string triedRelative = IOManager.IORegistry[CyFileType.ModelData].DefaultPaths
                         .TryGetRelativePath(powerProps.Object3D);
                     if (triedRelative != null)
                     {
-                        node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].DefaultPaths
+                        node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.ModelData].DefaultPaths
                             .GetAbsolutePath(triedRelative));
                         if (node != null)
                         {

@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 catalogSymbol.File = IOManager.IORegistry[CyFileType.SymbolFile2D].DefaultPaths.GetAbsolutePath(symbolProperties.SymbolFile);
 
                 catalogObject.Category = CatalogCategoryType.Objects;
-                catalogObject.File = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D);
+                catalogObject.File = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D);
 
 
                 if (symbolParent != null)
@@ -197,7 +197,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 }
                 // The Z position is stored whether or not a 3D object is enabled.
                 symbolProperties.FixedPosition.z = numPosZ.Value;
-                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(catalogObject.File);
+                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetRelativePath(catalogObject.File);
 
                 result = CyGUI.Base.UpdateDialogDataResult.DataValidated;
             }
@@ -634,7 +634,7 @@ namespace Torvolio.PlugIns.PowerPlan
                     numDepth3D.Value = CyMath.Util.Round(symbolProperties.Object3DSize.y, 4);
                     numHeight3D.Value = CyMath.Util.Round(symbolProperties.Object3DSize.z, 4);
                 }
-                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(e.FileName);
+                symbolProperties.Object3D = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetRelativePath(e.FileName);
             }
             OnDialogPageChanged(this, null);
         }
@@ -706,7 +706,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // Re-enabling 3D reloads the stored 3D file, which resets the size to that file's
             // extents and discards earlier manual sizes.
             if (chk3DObjects.Checked)
-                OnCatFileObject3DChaned(sender, new FileChangedEventArgs(IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D)));
+                OnCatFileObject3DChaned(sender, new FileChangedEventArgs(IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D)));
             else
                 UpdateDialogData(true);
         }

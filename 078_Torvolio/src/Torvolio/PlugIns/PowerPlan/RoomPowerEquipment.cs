@@ -1040,7 +1040,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // powerSymbolProps reaches the PowerSymbolProperties copy constructor.
             powerSymbolProperties.SetDefaultPosZ(result, this);
             powerSymbolProperties.SetPlaceSettings(result);
-            string absolutePath = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(powerSymbolProperties.Object3D);
+            string absolutePath = IOManager.IORegistry[CyFileType.SceneNode3DFile].DefaultPaths.GetAbsolutePath(powerSymbolProperties.Object3D);
             // Failing to load the 3D node only leaves Object3DSize unset. It must not stop the
             // symbol from being created.
             try

@@ -706,7 +706,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 // When the stored name does not resolve through the default search paths, an
                 // existing file path is returned as it is. Otherwise the stored name falls back to
                 // DefaultFinalFile.
-                if (IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(objFile) == null)
+                if (IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetAbsolutePath(objFile) == null)
                 {
                     try
                     {
@@ -721,13 +721,13 @@ namespace Torvolio.CaltaRa.Elements.Railing
                     }
                     objFile = DefaultFinalFile;
                 }
-                return IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(objFile);
+                return IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetAbsolutePath(objFile);
             }
             set
             {
                 // Paths are kept relative to the default search paths where possible, otherwise
                 // stored as given.
-                string relPath = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(value);
+                string relPath = IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetRelativePath(value);
                 objFile = relPath ?? value;
             }
         }
@@ -794,7 +794,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             {
                 // The same lookup as ObjFile, with extra handling for names starting with
                 // "objects" and a fallback to DefaultFinalFile.
-                if (IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(finalFile) == null)
+                if (IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetAbsolutePath(finalFile) == null)
                 {
                     try
                     {
@@ -829,11 +829,11 @@ namespace Torvolio.CaltaRa.Elements.Railing
                         }
                     }
                 }
-                return IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(finalFile);
+                return IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetAbsolutePath(finalFile);
             }
             set
             {
-                string relPath = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(value);
+                string relPath = IOManager.IORegistry[CyFileType.CyAsciiFile].DefaultPaths.GetRelativePath(value);
                 finalFile = relPath ?? value;
             }
         }

@@ -107,7 +107,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
                 // An absolute path registered for 3D files is preferred. After that comes the
                 // stored name if the file exists, and finally the default object file.
-                if (IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(_objectFileName) == null)
+                if (IOManager.IORegistry[CyFileType.G3DFileType].DefaultPaths.GetAbsolutePath(_objectFileName) == null)
                 {
                     if (File.Exists(_objectFileName))
                         return _objectFileName;
@@ -115,7 +115,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                         return DefaultObjectFile;
                 }
                 else
-                    return Path.Combine(IOManager.IORegistry[CyFileType.Object].DefaultPaths
+                    return Path.Combine(IOManager.IORegistry[CyFileType.G3DFileType].DefaultPaths
                        .GetAbsolutePath(_objectFileName));
             
             }
@@ -123,7 +123,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             {
                 // Names are stored relative to the 3D-file default paths when possible, so files
                 // stay portable. Otherwise the given value is kept as it is.
-                string temp = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(value);
+                string temp = IOManager.IORegistry[CyFileType.G3DFileType].DefaultPaths.GetRelativePath(value);
                 _objectFileName = (temp == null) ? value : temp;
             }
         }
