@@ -289,7 +289,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.cfsFinalFile.Category = CatalogCategoryType.Objects;
           this.cfsFinalFile.File = Path.Combine(GlobalConfig.CatalogPath, this.renderPostProperties.ObjFile);
           this.cfsSolidTexture.Category = CatalogCategoryType.Textures;
-          IORegister textureFileType = IOManager.IORegistry[CyFileType.Image];
+          IORegister textureFileType = IOManager.IORegistry[CyFileType.Bitmap];
           this.cfsSolidTexture.File = textureFileType.DefaultPaths.GetAbsolutePath(@"*\5_mtextur\mtextur_Metalle\mtextur_10128.png");
         }
         finally

@@ -130,7 +130,7 @@ namespace TorvolioObjectScaling {
 				// throw ArgumentOutOfRangeException.
 				if (materialFile.StartsWith("*")) {
 					return System.IO.Path.Combine(
-						IOManager.IORegistry[CyFileType.Material].DefaultPaths.GetDefaultPath(),
+						IOManager.IORegistry[CyFileType.MaterialFile].DefaultPaths.GetDefaultPath(),
 						materialFile.Remove(0, 2));
 				}
 				// Any other value, including an empty one, is returned as stored.

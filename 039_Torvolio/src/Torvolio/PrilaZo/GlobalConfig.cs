@@ -36,6 +36,10 @@ namespace Torvolio.PrilaZo
         // object files): each has a register of its own with the object folders.
         private static readonly CyFileType[] ObjectFileTypes = { CyFileType.CyAsciiFile, CyFileType.G3DFileType, CyFileType.Object3D,
             CyFileType.InteriorObjects, CyFileType.ModelData, CyFileType.SymbolFile3D, CyFileType.SceneNode3DFile, CyFileType.ObjectsD3D };
+        // The names the program's files read the texture and material folders under (the fill bitmaps, the fences'
+        // textures, the object converter's materials).
+        private static readonly CyFileType[] ImageFileTypes = { CyFileType.BitmapFile, CyFileType.Bitmap };
+        private static readonly CyFileType[] MaterialFileTypes = { CyFileType.MaterialFile };
 
         #region Const
         public const string CyViewerInteropMessage = "BrimezaCyViewerInterop";        
@@ -680,8 +684,11 @@ namespace Torvolio.PrilaZo
             IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Scene].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
-            IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
+            foreach (CyFileType imageFileType in ImageFileTypes)
+                IOManager.IORegistry[imageFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
             // Projects, patterns and report templates are registered without a display name and as
             // user-defined locations. The Catalog entries carry localized names.
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
@@ -719,8 +726,11 @@ namespace Torvolio.PrilaZo
             foreach (CyFileType objectFileType in ObjectFileTypes)
                 IOManager.IORegistry[objectFileType].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
-            IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
+            foreach (CyFileType imageFileType in ImageFileTypes)
+                IOManager.IORegistry[imageFileType].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
 
             // Local user location
             // My files
@@ -729,6 +739,8 @@ namespace Torvolio.PrilaZo
             foreach (CyFileType objectFileType in ObjectFileTypes)
                 IOManager.IORegistry[objectFileType].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjects"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyMaterials"), PathLocation.LocalUserPath);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyMaterials"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyGraphics2D"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjectGroups"), PathLocation.LocalUserPath);
             #endregion
@@ -1138,13 +1150,16 @@ namespace Torvolio.PrilaZo
             if (string.IsNullOrEmpty(texturePath))
                 texturePath = ResourceHelper.GetString("strDefaultImagesPath");
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.UserPath = Path.Combine(appFilesDir, texturePath);
-            IOManager.IORegistry[CyFileType.BitmapFile].DefaultPaths.UserPath = Path.Combine(appFilesDir, texturePath);
+            foreach (CyFileType imageFileType in ImageFileTypes)
+                IOManager.IORegistry[imageFileType].DefaultPaths.UserPath = Path.Combine(appFilesDir, texturePath);
 
             // Materials
             string materialsPath = ConfigurationManager.AppSettings["User-MaterialsPath"];
             if (string.IsNullOrEmpty(materialsPath))
                 materialsPath = ResourceHelper.GetString("strDefaultMaterialsPath");
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.UserPath = Path.Combine(appFilesDir, materialsPath);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.UserPath = Path.Combine(appFilesDir, materialsPath);
 
             // Symbols
             string symbolsPath = ConfigurationManager.AppSettings["User-SymbolsPath"];
