@@ -3334,7 +3334,7 @@ namespace Torvolio.CyCore
 				string meshFileName = meshObject.Filename;
 				string meshFilePath;
 				if(PathListItem.IsRelativePath(meshFileName))
-					meshFilePath = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetAbsolutePath(meshFileName);
+					meshFilePath = IOManager.IORegistry[CyFileType.Mesh_3D].DefaultPaths.GetAbsolutePath(meshFileName);
 				else
 					meshFilePath = meshFileName;
 				if(string.IsNullOrEmpty(meshFilePath) || !File.Exists(meshFilePath))

@@ -72,7 +72,7 @@ namespace Torvolio.CyCore.Graphics3D
 			transformation.CopyValuesFrom( visualizationObject.WorldTransform );
             // The path is stored relative to the default object paths when possible. If no
             // relative path is found, it falls back to the path as given.
-            fileName = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(objectFileName);
+            fileName = IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetRelativePath(objectFileName);
             if( fileName == null || fileName == string.Empty ) {
                 fileName = objectFileName;
             }
@@ -114,7 +114,7 @@ namespace Torvolio.CyCore.Graphics3D
                 fileName = string.Empty;
             }
             else {
-                fileName = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetRelativePath(objectFileName);
+                fileName = IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetRelativePath(objectFileName);
                 if( fileName == null || fileName == string.Empty ) {
                     fileName = objectFileName;
                 }
@@ -187,7 +187,7 @@ namespace Torvolio.CyCore.Graphics3D
                 if( buffer == null ) {
                     throw new ObjectFileNotFoundException( "MeshObjectContentsNotFound", filenameAsLoaded );
                 }
-                ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Object].FindLoaderByExtension("cyg") as ISceneNodeLoader;
+                ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.ObjectFile].FindLoaderByExtension("cyg") as ISceneNodeLoader;
                 if( loader == null ) {
                     throw new ObjectFileNotFoundException( "MeshObjectContentsNotFound", filenameAsLoaded );
                 }
@@ -582,11 +582,11 @@ namespace Torvolio.CyCore.Graphics3D
                     }
                     else if( writingType == FileEmbeddingType.OnlyIfNotLocal ) {
                         // embed if the file is not in one of the default directories
-                        doWriteFile = ( IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath( fileName ) == null);
+                        doWriteFile = ( IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetAbsolutePath( fileName ) == null);
                     }
                     // embedding is only supported in the native format for meshes, i.e. *.cyg
                     if( doWriteFile ) {
-                        ISceneNodeWriter writer = IOManager.IORegistry[CyFileType.Object].FindWriterByExtension( "cyg" ) as ISceneNodeWriter;
+                        ISceneNodeWriter writer = IOManager.IORegistry[CyFileType.ObjectFile].FindWriterByExtension( "cyg" ) as ISceneNodeWriter;
                         if( writer != null ) {
                             MemoryStream ms = new MemoryStream();
                             // If the cyg writer is missing or fails, fileEmbedded is written as

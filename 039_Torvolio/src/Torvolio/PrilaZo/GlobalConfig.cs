@@ -32,10 +32,10 @@ namespace Torvolio.PrilaZo
 {
     public sealed class GlobalConfig
     {
-        // The names the program's files read the object folders under (the railings', fences' and power plan's
-        // object files): each has a register of its own with the object folders.
+        // The names the program's files read the object folders under (the railings', fences', power plan's and
+        // mesh objects' files): each has a register of its own with the object folders.
         private static readonly CyFileType[] ObjectFileTypes = { CyFileType.CyAsciiFile, CyFileType.G3DFileType, CyFileType.Object3D,
-            CyFileType.InteriorObjects, CyFileType.ModelData, CyFileType.SymbolFile3D, CyFileType.SceneNode3DFile, CyFileType.ObjectsD3D };
+            CyFileType.InteriorObjects, CyFileType.ModelData, CyFileType.SymbolFile3D, CyFileType.SceneNode3DFile, CyFileType.ObjectsD3D, CyFileType.ObjectFile };
         // The names the program's files read the texture and material folders under (the fill bitmaps, the fences'
         // textures, the object converter's materials).
         private static readonly CyFileType[] ImageFileTypes = { CyFileType.BitmapFile, CyFileType.Bitmap };
@@ -682,6 +682,7 @@ namespace Torvolio.PrilaZo
                 IOManager.IORegistry[objectFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             // the catalog's objects are its meshes and scenes (.cyg), found under these types too
             IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.Mesh_3D].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Scene].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
             foreach (CyFileType imageFileType in ImageFileTypes)

@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.Converter
                         // Each extension is appended as "*" + extension + ";*", so the string
                         // always ends in a stray ";*".
                         string _filter = "*";
-                        foreach ( IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.Object].LoadableFileTypes )
+                        foreach ( IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.TORVOLIO3D].LoadableFileTypes )
                         {
                             FileTypeDescription fileTypeD = fileTypeDescription as FileTypeDescription;
                             for ( int i = 0; i < fileTypeD.Extensions.Length; i++ ) 
@@ -294,7 +294,7 @@ namespace Torvolio.PlugIns.Converter
                 buildStandardList = true;
             }
 
-            foreach ( IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.Object].LoadableFileTypes )
+            foreach ( IFileTypeDescription fileTypeDescription in IOManager.IORegistry[CyFileType.TORVOLIO3D].LoadableFileTypes )
             {
                 FileTypeDescription fileTypeD = fileTypeDescription as FileTypeDescription;
 

@@ -575,7 +575,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				if (fenceProps.UseSegmentObject3D)
 				{
 					visualizationObject.Selectable = true;
-					ISceneNode node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(fenceProps.ObjFile));
+					ISceneNode node = SceneManager.LoadSceneNode(IOManager.IORegistry[CyFileType.ObjectFile].DefaultPaths.GetAbsolutePath(fenceProps.ObjFile));
 					node.Selectable = true;
 					node.HardCenterObject();
 					double heightWithoutHandrail = fenceProps.Height - (fenceProps.WithHandrail ? fenceProps.DefaultSegment.Handrail.Height : 0.0);
