@@ -32,6 +32,15 @@ namespace Torvolio.PrilaZo
 {
     public sealed class GlobalConfig
     {
+        // The names the program's files read the object folders under (the railings', fences', power plan's and
+        // mesh objects' files): each has a register of its own with the object folders.
+        private static readonly CyFileType[] ObjectFileTypes = { CyFileType.CyAsciiFile, CyFileType.G3DFileType, CyFileType.Object3D,
+            CyFileType.InteriorObjects, CyFileType.ModelData, CyFileType.SymbolFile3D, CyFileType.SceneNode3DFile, CyFileType.ObjectsD3D, CyFileType.ObjectFile };
+        // The names the program's files read the texture and material folders under (the fill bitmaps, the fences'
+        // textures, the object converter's materials).
+        private static readonly CyFileType[] ImageFileTypes = { CyFileType.BitmapFile, CyFileType.Bitmap };
+        private static readonly CyFileType[] MaterialFileTypes = { CyFileType.MaterialFile };
+
         #region Const
         public const string CyViewerInteropMessage = "BrimezaCyViewerInterop";        
         public const int DefaultLCID = 1031;
@@ -669,16 +678,31 @@ namespace Torvolio.PrilaZo
 
             // Catalog
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             // the catalog's objects are its meshes and scenes (.cyg), found under these types too
             IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.Mesh_3D].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Scene].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
+            foreach (CyFileType imageFileType in ImageFileTypes)
+                IOManager.IORegistry[imageFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
             // Projects, patterns and report templates are registered without a display name and as
             // user-defined locations. The Catalog entries carry localized names.
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
+            IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
+            IOManager.IORegistry[CyFileType.Project].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogGraphics2D"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjectGroups"), PathLocation.Catalog); 
+            // the window hands the catalog its folders from the registers of the catalog's file types
+            IOManager.IORegistry[CyFileType.CyObjectFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.CyTextureFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.CyMaterialFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.CyGraphics2DFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogGraphics2D"), PathLocation.Catalog);
+            IOManager.IORegistry[CyFileType.CyObjectGroupFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjectGroups"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Pattern].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathPatterns", "Patterns"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.ReportTemplate].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathReportTemplates", "Templates"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             // the report writers and their settings look for the templates in the report register's first default path
@@ -695,17 +719,29 @@ namespace Torvolio.PrilaZo
             {
                 // Exception: The first AEC will be the first search path for objects.
                 IOManager.IORegistry[CyFileType.Object].DefaultPaths.Add(m_AECPaths[0]);
+                foreach (CyFileType objectFileType in ObjectFileTypes)
+                    IOManager.IORegistry[objectFileType].DefaultPaths.Add(m_AECPaths[0]);
             }
             // Appending database paths
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
+            foreach (CyFileType imageFileType in ImageFileTypes)
+                IOManager.IORegistry[imageFileType].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.AddPath(DatabasePath, PathFlags.ReadOnly, null, PathLocation.HiddenPath);
 
             // Local user location
             // My files
             string localPath = GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true);
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjects"), PathLocation.LocalUserPath);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjects"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyMaterials"), PathLocation.LocalUserPath);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyMaterials"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyGraphics2D"), PathLocation.LocalUserPath);
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddPath(Path.Combine(localPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups")), PathFlags.ReadOnly, ResourceHelper.GetString("strMyObjectGroups"), PathLocation.LocalUserPath);
             #endregion
@@ -1100,24 +1136,31 @@ namespace Torvolio.PrilaZo
             if (string.IsNullOrEmpty(documentPath))
                 documentPath = ResourceHelper.GetString("strDefaultProjectsPath");
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.UserPath = Path.Combine(appFilesDir, documentPath);
+            IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.UserPath = Path.Combine(appFilesDir, documentPath);
 
             // Objects
             string objectsPath = ConfigurationManager.AppSettings["User-ObjectsPath"];
             if (string.IsNullOrEmpty(objectsPath))
                 objectsPath = ResourceHelper.GetString("strDefaultObjectsPath");
             IOManager.IORegistry[CyFileType.Object].DefaultPaths.UserPath = Path.Combine(appFilesDir, objectsPath);
+            foreach (CyFileType objectFileType in ObjectFileTypes)
+                IOManager.IORegistry[objectFileType].DefaultPaths.UserPath = Path.Combine(appFilesDir, objectsPath);
 
             // Textures
             string texturePath = ConfigurationManager.AppSettings["User-ImagesPath"];
             if (string.IsNullOrEmpty(texturePath))
                 texturePath = ResourceHelper.GetString("strDefaultImagesPath");
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.UserPath = Path.Combine(appFilesDir, texturePath);
+            foreach (CyFileType imageFileType in ImageFileTypes)
+                IOManager.IORegistry[imageFileType].DefaultPaths.UserPath = Path.Combine(appFilesDir, texturePath);
 
             // Materials
             string materialsPath = ConfigurationManager.AppSettings["User-MaterialsPath"];
             if (string.IsNullOrEmpty(materialsPath))
                 materialsPath = ResourceHelper.GetString("strDefaultMaterialsPath");
             IOManager.IORegistry[CyFileType.Material].DefaultPaths.UserPath = Path.Combine(appFilesDir, materialsPath);
+            foreach (CyFileType materialFileType in MaterialFileTypes)
+                IOManager.IORegistry[materialFileType].DefaultPaths.UserPath = Path.Combine(appFilesDir, materialsPath);
 
             // Symbols
             string symbolsPath = ConfigurationManager.AppSettings["User-SymbolsPath"];

@@ -1017,7 +1017,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // Path.Combine with a single element simply returns the resolved absolute symbol path.
             string text = Path.Combine(new string[1]
             {
-               IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetAbsolutePath(powerItemInfo.File)
+               IOManager.IORegistry[CyFileType.SymbolFile].DefaultPaths.GetAbsolutePath(powerItemInfo.File)
             });
             // If the symbol file is missing, nothing is added and no error is raised.
             if (!File.Exists(text))
@@ -1040,7 +1040,7 @@ namespace Torvolio.PlugIns.PowerPlan
             // powerSymbolProps reaches the PowerSymbolProperties copy constructor.
             powerSymbolProperties.SetDefaultPosZ(result, this);
             powerSymbolProperties.SetPlaceSettings(result);
-            string absolutePath = IOManager.IORegistry[CyFileType.Object].DefaultPaths.GetAbsolutePath(powerSymbolProperties.Object3D);
+            string absolutePath = IOManager.IORegistry[CyFileType.SceneNode3DFile].DefaultPaths.GetAbsolutePath(powerSymbolProperties.Object3D);
             // Failing to load the 3D node only leaves Object3DSize unset. It must not stop the
             // symbol from being created.
             try
