@@ -39,11 +39,6 @@ namespace Torvolio.PrilaZo.IO {
         MeshData,
         None,
         GenericData,
-        // named by the ACP loader
-        Archicad,
-        ArchicadScene,
-        CyCore,
-        ObjectSineVisuFile,
         Unknown = 98,
         Custom = 99,
         // The other names the program's files give file types, each a type of its own. The numbers before
