@@ -16,6 +16,7 @@ using Torvolio.CyMath;
 using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.CyMath.Geo3D;
+using Torvolio.Tests;
 using Xunit;
 
 namespace Torvolio.CaltaRa.Tests
@@ -28,48 +29,51 @@ namespace Torvolio.CaltaRa.Tests
         [Fact]
         public void WallQuantitiesWithAnOpeningCutOut()
         {
-            BStory story = Model.NewDocument();
-            Document doc = story.Document;
-            BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
-            if (props.Count == 0)
+            ProgramWindow.Run(window =>
             {
-                props.Add(new BaseWallProperties(typeof(BaseWall), (int)WallType.Outer, false));
-                props.Add(new BaseLayoutProperties(typeof(BaseWall), (int)WallType.Outer, true));
-            }
-            BaseWallProperties wallProps = (BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties));
-            if (wallProps.Materials.Count == 0)
-                wallProps.CreateDefaultMaterials();
-            BaseWall wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
-            doc.Insert(wall, story.CurrentFoil, "Wall");
-            double h = wall.Height, t = wall.Thickness;
-            Assert.Equal(5, wall.Length, 6);
-            Assert.Equal(2 * (5 + t) * h, wall.GetArea(WallAreaType.SurfaceArea), 6);
-            Assert.Equal(5 * t * h, wall.GetVolume(), 6);
-            Assert.All(wall.LayoutProps.Layers.Cast<BaseLayer>(), l => Assert.False(string.IsNullOrEmpty(l.Material.Name)));
+                BStory story = Model.NewDocument(window);
+                Document doc = story.Document;
+                BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
+                if (props.Count == 0)
+                {
+                    props.Add(new BaseWallProperties(typeof(BaseWall), (int)WallType.Outer, false));
+                    props.Add(new BaseLayoutProperties(typeof(BaseWall), (int)WallType.Outer, true));
+                }
+                BaseWallProperties wallProps = (BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties));
+                if (wallProps.Materials.Count == 0)
+                    wallProps.CreateDefaultMaterials();
+                BaseWall wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
+                doc.Insert(wall, story.CurrentFoil, "Wall");
+                double h = wall.Height, t = wall.Thickness;
+                Assert.Equal(5, wall.Length, 6);
+                Assert.Equal(2 * (5 + t) * h, wall.GetArea(WallAreaType.SurfaceArea), 6);
+                Assert.Equal(5 * t * h, wall.GetVolume(), 6);
+                Assert.All(wall.LayoutProps.Layers.Cast<BaseLayer>(), l => Assert.False(string.IsNullOrEmpty(l.Material.Name)));
 
-            // the hole polygon tool: a 1 x 1 outline centred on the origin, its centre at 2.5 m along the wall
-            // and 1.5 m up (HoleToolUtil.CreateAndInsertHole)
-            BasePropertiesCollList holeProps = new BasePropertiesCollList { new BaseHoleProperties(HoleType.Wall) };
-            ((BaseHoleProperties)holeProps[0]).ParapetHeight = 1.0;
-            Poly2 square = new Poly2();
-            square.Points.Add(new Vector2(-0.5, -0.5));
-            square.Points.Add(new Vector2(0.5, -0.5));
-            square.Points.Add(new Vector2(0.5, 0.5));
-            square.Points.Add(new Vector2(-0.5, 0.5));
-            BaseOpeningElementContour contour = new BaseOpeningElementContour();
-            contour.Origin.CopyValuesFrom(square.Points[0]);
-            contour.AddPoly(square);
-            Vector3 normal = wall.GetInnerWallSide().GetNormal();
-            Transform3D place = new Transform3D();
-            place.RotateZ(BaseOpening.GetNormalRotationZ(normal));
-            place.Move(new Vector3(2.5, 0, 1.5));
-            BaseHole hole = new BaseHole(doc, wall, contour, place, normal, holeProps, HoleType.Wall, false);
-            wall.AddChildElement(hole, false);
-            doc.Insert(hole, story.CurrentFoil, "Hole");
-            double cut = 1.0;
-            Assert.Equal(5, wall.Length, 6);
-            Assert.Equal(5 * h - cut, wall.GetWallSideArea(0, true), 6);
-            Assert.Equal((5 * h - cut) * t, wall.GetVolume(), 6);
+                // the hole polygon tool: a 1 x 1 outline centred on the origin, its centre at 2.5 m along the wall
+                // and 1.5 m up (HoleToolUtil.CreateAndInsertHole)
+                BasePropertiesCollList holeProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseHole), (int)HoleType.Wall);
+                ((BaseHoleProperties)holeProps.GetTypedObject(typeof(BaseHoleProperties))).ParapetHeight = 1.0;
+                Poly2 square = new Poly2();
+                square.Points.Add(new Vector2(-0.5, -0.5));
+                square.Points.Add(new Vector2(0.5, -0.5));
+                square.Points.Add(new Vector2(0.5, 0.5));
+                square.Points.Add(new Vector2(-0.5, 0.5));
+                BaseOpeningElementContour contour = new BaseOpeningElementContour();
+                contour.Origin.CopyValuesFrom(square.Points[0]);
+                contour.AddPoly(square);
+                Vector3 normal = wall.GetInnerWallSide().GetNormal();
+                Transform3D place = new Transform3D();
+                place.RotateZ(BaseOpening.GetNormalRotationZ(normal));
+                place.Move(new Vector3(2.5, 0, 1.5));
+                BaseHole hole = new BaseHole(doc, wall, contour, place, normal, holeProps, HoleType.Wall, false);
+                wall.AddChildElement(hole, false);
+                doc.Insert(hole, story.CurrentFoil, "Hole");
+                double cut = 1.0;
+                Assert.Equal(5, wall.Length, 6);
+                Assert.Equal(5 * h - cut, wall.GetWallSideArea(0, true), 6);
+                Assert.Equal((5 * h - cut) * t, wall.GetVolume(), 6);
+            });
         }
 
         /// <summary>The stair tool's step rule: a straight 3.5 m flight over 2.8 m takes the step count whose

@@ -7,6 +7,7 @@ using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore.Collections;
 using Torvolio.CyMath;
 using Torvolio.CyMath.Geo2D;
+using Torvolio.Tests;
 using Xunit;
 
 namespace Torvolio.CaltaRa.Tests
@@ -78,15 +79,18 @@ namespace Torvolio.CaltaRa.Tests
         [InlineData(FoundationType.BasePlate, 0.4)]
         public void AFoundationsVolumeIsItsFootprintTimesItsThickness(FoundationType type, double thickness)
         {
-            BStory story = Model.NewDocument();
-            var props = new BasePropertiesCollList { new BaseFoundationProperties(type, true), new BaseLayoutProperties(typeof(BaseFoundation), 0, true) };
-            var footprint = new Poly2 { Closed = true };
-            footprint.Points.AddRange(new[] { new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 3), new Vector2(0, 3) });
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                var props = new BasePropertiesCollList { new BaseFoundationProperties(type, true), new BaseLayoutProperties(typeof(BaseFoundation), 0, true) };
+                var footprint = new Poly2 { Closed = true };
+                footprint.Points.AddRange(new[] { new Vector2(0, 0), new Vector2(5, 0), new Vector2(5, 3), new Vector2(0, 3) });
 
-            var slab = new BaseFoundation(story.Document, story.CurrentFoil, footprint, props);
-            Assert.Equal(story.Height - thickness, slab.FoundationProps.Level, 9);
-            Assert.Equal(15 * thickness, slab.GetVolume(), 6);
-            Assert.Equal(15, slab.GetArea(), 6);
+                var slab = new BaseFoundation(story.Document, story.CurrentFoil, footprint, props);
+                Assert.Equal(story.Height - thickness, slab.FoundationProps.Level, 9);
+                Assert.Equal(15 * thickness, slab.GetVolume(), 6);
+                Assert.Equal(15, slab.GetArea(), 6);
+            });
         }
     }
 }

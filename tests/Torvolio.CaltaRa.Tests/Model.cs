@@ -1,55 +1,26 @@
-using System;
 using System.Linq;
-using System.Reflection;
-using System.Runtime.Remoting.Messaging;
-using System.Runtime.Remoting.Proxies;
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyCore;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
 
 namespace Torvolio.CaltaRa.Tests
 {
-    /// <summary>The start as Main and the window run it; a new document as NewDocument makes it.
-    /// The window (IMDIParent) takes every call and does nothing.</summary>
-    public class Model : RealProxy
+    /// <summary>The program as its window starts it; a new document of the window (File/New) whose building elements
+    /// are drawn in a plan view (Window > New 2D view).</summary>
+    static class Model
     {
-        Model() : base(typeof(IMDIParent)) { }
-
-        public override IMessage Invoke(IMessage msg)
-        {
-            var call = (IMethodCallMessage)msg;
-            Type t = ((MethodInfo)call.MethodBase).ReturnType;
-            return new ReturnMessage(t.IsValueType && t != typeof(void) ? Activator.CreateInstance(t) : null, null, 0, null, call);
-        }
-
-        static bool started;
-
         public static void Start()
         {
-            if (started) return;
-            started = true;
-            PrilaZo.GlobalConfig.Initialize();
-            PrilaZo.VersionResources.Initialize();
-            PrilaZo.IO.IOManager.Initialize();
-            PrilaZo.GlobalConfig.ReadExeConfigFile();
-            Application.Initialize();
-            Application.RegisterCoreBaseObjectTypes();
-            Application.RegisterCoreBaseProperties();
-            CyVisu.Public.SceneManager.StartupInitialize();
-            Application.MDIParent = (IMDIParent)new Model().GetTransparentProxy();
-            AECManager.Initialize();
+            ProgramWindow.Window.GetType();
         }
 
-        public static BStory NewDocument()
+        /// <summary>Runs on the window's thread; returns the new document's story.</summary>
+        public static BStory NewDocument(MDIParent window)
         {
-            Start();
-            var doc = new Document();
-            Application.DocList.Add(doc);
-            doc.AddFoil(new BFoilInternal(doc, "Work", new WorkingPlane("Work")), true);
-            doc.AddFoil(new BFoilShell(doc, new WorkingPlane("Shell")), true);
-            doc.DocUndoManager.Activate();
-            typeof(DocumentManager).GetMethod("OnDocumentCreated", BindingFlags.NonPublic | BindingFlags.Instance)
-                .Invoke(Application.DocManager, new object[] { new DocumentEventArgs(doc) });
-            return AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            return AECManager.GetEnvironment(Application.ActiveDocument).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().Single();
         }
     }
 }

@@ -1,5 +1,6 @@
 using Torvolio.CaltaRa.Model;
 using Torvolio.CyMath;
+using Torvolio.Tests;
 using Xunit;
 
 namespace Torvolio.CaltaRa.Tests
@@ -10,25 +11,31 @@ namespace Torvolio.CaltaRa.Tests
         [Fact]
         public void ANewDocumentHasOneStoryAtTheBuildingsBaseLevel()
         {
-            BStory story = Model.NewDocument();
-            Assert.Equal(story.Building.Props.BaseLevel, story.Level);
-            Assert.Equal(story.Height, story.Building.GetHeight());
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                Assert.Equal(story.Building.Props.BaseLevel, story.Level);
+                Assert.Equal(story.Height, story.Building.GetHeight());
+            });
         }
 
         /// <summary>A story put in above the ground story lifts the stories above by its height.</summary>
         [Fact]
         public void AStoryPutInBetweenLiftsTheStoriesAbove()
         {
-            BStory ground = Model.NewDocument();
-            BBuilding building = ground.Building;
-            var top = new BStory(ground.Document, building, ground.Props, 2.8, true);
-            building.AddStory(ground, top, true);
-            var middle = new BStory(ground.Document, building, new StoryProperties { Height = 2.5 }, 2.8, true);
-            building.NewStoryRelocateAdjacent(ground, 2.5, true);
-            building.AddStory(ground, middle, true);
-            Assert.Equal(5.3, top.GetLowestLevel(), 9);
-            Assert.Same(middle, building.GetAdjacentStory(top, false));
-            Assert.Equal(8.1, building.GetHeight(), 9);
+            ProgramWindow.Run(window =>
+            {
+                BStory ground = Model.NewDocument(window);
+                BBuilding building = ground.Building;
+                var top = new BStory(ground.Document, building, ground.Props, 2.8, true);
+                building.AddStory(ground, top, true);
+                var middle = new BStory(ground.Document, building, new StoryProperties { Height = 2.5 }, 2.8, true);
+                building.NewStoryRelocateAdjacent(ground, 2.5, true);
+                building.AddStory(ground, middle, true);
+                Assert.Equal(5.3, top.GetLowestLevel(), 9);
+                Assert.Same(middle, building.GetAdjacentStory(top, false));
+                Assert.Equal(8.1, building.GetHeight(), 9);
+            });
         }
 
         /// <summary>Levels at a plan position with no room or ceiling there.</summary>
@@ -38,10 +45,13 @@ namespace Torvolio.CaltaRa.Tests
         [InlineData(StoryLevelType.FinishedCeiling, true, 2.8)]
         public void LevelAtAPosition(StoryLevelType type, bool relative, double expected)
         {
-            BStory story = Model.NewDocument();
-            story.Props.FloorHeightPreset = 0.08;
-            story.Height = 2.8;
-            Assert.Equal(expected, story.LevelAtPos(new Vector2(1, 1), type, relative), 9);
+            ProgramWindow.Run(window =>
+            {
+                BStory story = Model.NewDocument(window);
+                story.Props.FloorHeightPreset = 0.08;
+                story.Height = 2.8;
+                Assert.Equal(expected, story.LevelAtPos(new Vector2(1, 1), type, relative), 9);
+            });
         }
     }
 }
