@@ -15,7 +15,7 @@ namespace Torvolio.PlugIns.StartWizard.Tests
         /// <summary>Start > New project in a plan view of a new document: the project wizard is gone through with its
         /// proposals (Next to Finish), its contour tool takes the plan's place, and the story holds the plan's walls
         /// with a roof on them.</summary>
-        [Fact(Skip = "In a new home folder the wizard's floor plan page proposes no lengths (it says the dimensions give no valid plan), so Finish starts no contour tool; typing the lengths into the page is not done yet")]
+        [Fact(Skip = "Finish opens a 3D view when the document has none, and no 3D view opens here: its view map names its renderer by a hidden string, which stays undecoded (the exception is logged, so no contour tool starts)")]
         public void TheProjectWizardBuildsThePlansWallsAndRoof()
         {
             ProgramWindow.Run(window =>
