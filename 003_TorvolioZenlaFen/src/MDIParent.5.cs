@@ -382,7 +382,11 @@ namespace Torvolio.ZenlaFen
                         else view.FormProps.OnInvisibleRecreation();
                     }
                     else
+                    {
                         view.Show();
+                        // Mono leaves the child that was active before active: the new view is made the active one.
+                        view.Activate();
+                    }
                 }
 
                 return view;

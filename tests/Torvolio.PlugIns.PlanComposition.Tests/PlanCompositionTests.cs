@@ -1,7 +1,8 @@
+using System;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CyCore;
-using Torvolio.CyCore.Collections;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.CyMath;
 using Torvolio.PlugIns.PlanComposition.Plan;
@@ -15,33 +16,34 @@ namespace Torvolio.PlugIns.PlanComposition.Tests
     public class PlanCompositionTests
     {
         /// <summary>The plug-in the program loaded refuses this application (its AppGuid check); behind it, in a new
-        /// document of the window, a sheet of A3 at 1:100 is made as the plan tool makes it (its border 42 x 29.7 drawing units) and
-        /// a 10 x 6 frame is placed on it as the add tool does: the frame shows a top view at fixed scale, so its
-        /// view port is the frame times the view's scale (50) over the sheet's (100): 5 x 3.</summary>
+        /// document of the window, its plan tool opens a sheet view (1:100 chosen in its properties dialog) and
+        /// its 2D frame tool takes the corners of a 10 x 6 frame: the frame shows a top view at 1:50, so its view port
+        /// is the frame times 50 over the sheet's 100: 5 x 3.</summary>
         [Fact]
-        public void SheetTakesAViewFrameWhoseViewPortFollowsTheScales()
+        public void ThePlanToolsMakeASheetWithAViewFrame()
         {
             ProgramWindow.Run(window =>
             {
-                Assert.False(CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn is PlanComposition).Initialized);
+                PlugInData data = CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn is PlanComposition);
+                Assert.False(data.Initialized);
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
                 Document doc = Application.ActiveDocument;
-                var props = new BasePropertiesCollList(null, 2);
-                props.Add(new ViewPlanProperties { ObjectName = "Sheet", Scale = 100 });
-                props.Add(new ViewPlanSheetProperties { SheetSize = new System.Drawing.SizeF(0.42f, 0.297f) });
-                IView view = PlanComposition.CreatePlanView(doc, props);
-                var sheet = (ViewMapPlan)view.ViewMap;
-                var foil = (BViewPlan)sheet.ViewFoil;
-                Assert.Equal(42.0, foil.PlanWidth, 4);
-                Assert.Equal(29.7, foil.PlanHeight, 4);
+                ProgramWindow.Answering(form =>
+                {
+                    foreach (ComboBox scale in ProgramWindow.AllControls(form).OfType<ComboBox>().Where(c => c.Name == "cboScale"))
+                        scale.SelectedItem = "1:100";
+                    return ProgramWindow.Confirm(form);
+                }, () => typeof(PlanComposition).GetMethod("OnPlanTool", BindingFlags.NonPublic | BindingFlags.Instance)
+                    .Invoke(data.PlugIn, new object[] { Application.ActiveView, Guid.Empty }));
+                IView view = Application.ActiveView;
+                var foil = (BViewPlan)((ViewMapPlan)view.ViewMap).ViewFoil;
+                Assert.Equal(100.0, foil.Scale);
 
-                var frame = new BPlanChild2D(doc, new Vector3(5, 5, 0), new Vector3(15, 11, 0), sheet);
-                doc.InsertExclusively(frame, sheet, "Add");
-                Assert.Contains(frame, foil.BaseObjectList.Cast<object>());
-                BViewPlanChild childFoil = doc.DocumentGroup.BaseObjectList.OfType<BViewPlanChild>().Single();
-                Assert.Same(childFoil, frame.ViewMapChild.ViewFoil);
+                typeof(PlanComposition).GetMethod("OnPlanChild2DTool", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { view, Guid.Empty });
+                ProgramWindow.Point(5, 5);
+                ProgramWindow.Point(15, 11);
+                BPlanChild2D frame = Assert.Single(foil.BaseObjectList.OfType<BPlanChild2D>());
                 Assert.Contains(frame.ViewMapChild.ViewMan, doc.ViewManContainer.Cast<ViewMan>());
-
                 Vector3 min = new Vector3(), max = new Vector3();
                 frame.ViewMapChild.GetType().GetMethod("GetViewPort").Invoke(frame.ViewMapChild, new object[] { min, max });
                 Assert.Equal(5.0, max.x - min.x, 6);

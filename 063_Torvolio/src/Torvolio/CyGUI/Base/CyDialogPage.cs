@@ -698,8 +698,8 @@ namespace Torvolio.CyGUI.Base
 		}
 
 		/// <summary>
-		/// A text typed into a text box of the page, also in its group boxes and panels, raises the
-		/// page's DialogPageChanging, so closing or applying the page copies it into the data.
+		/// A text typed into a text box of the page, or an entry chosen in a combo box, also in its group boxes
+		/// and panels, raises the page's DialogPageChanging, so closing or applying the page copies it into the data.
 		/// </summary>
 		protected override void OnControlAdded(ControlEventArgs e)
 		{
@@ -713,6 +713,8 @@ namespace Torvolio.CyGUI.Base
 				return;
 			if (control is TextBoxBase)
 				control.TextChanged += delegate(object sender, EventArgs e) { DialogPageChanging(sender, e); };
+			if (control is ComboBox)
+				((ComboBox)control).SelectedIndexChanged += delegate(object sender, EventArgs e) { DialogPageChanging(sender, e); };
 			control.ControlAdded += delegate(object sender, ControlEventArgs e) { JoinTextBoxes(e.Control); };
 			foreach (Control child in control.Controls)
 				JoinTextBoxes(child);
