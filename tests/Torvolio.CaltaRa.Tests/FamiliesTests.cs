@@ -34,14 +34,6 @@ namespace Torvolio.CaltaRa.Tests
                 BStory story = Model.NewDocument(window);
                 Document doc = story.Document;
                 BasePropertiesCollList props = Application.BaseProps.FindBasePropertiesList(typeof(BaseWall), (int)WallType.Outer);
-                if (props.Count == 0)
-                {
-                    props.Add(new BaseWallProperties(typeof(BaseWall), (int)WallType.Outer, false));
-                    props.Add(new BaseLayoutProperties(typeof(BaseWall), (int)WallType.Outer, true));
-                }
-                BaseWallProperties wallProps = (BaseWallProperties)props.GetTypedObject(typeof(BaseWallProperties));
-                if (wallProps.Materials.Count == 0)
-                    wallProps.CreateDefaultMaterials();
                 BaseWall wall = new BaseWall(doc, story, new Vector3(0, 0, 0), new Vector3(5, 0, 0), 0, 0, props);
                 doc.Insert(wall, story.CurrentFoil, "Wall");
                 double h = wall.Height, t = wall.Thickness;
