@@ -22,11 +22,11 @@ namespace Torvolio.PrilaZo.IO
             this.extensions = Array.ConvertAll(extensions, e => !string.IsNullOrEmpty(e) && e[0] != '.' && e[0] != '#' ? "." + e : e);
         }
 
-        /// <summary>A file type of the given CyFileType with one empty extension slot, filled by the caller.</summary>
-        public FileTypeDescription(string description, int fileType)
+        /// <summary>A file type with extensionCount empty extension slots, filled by the caller.</summary>
+        public FileTypeDescription(string description, int extensionCount)
         {
             this.description = description;
-            this.extensions = new string[1];
+            this.extensions = new string[extensionCount];
         }
 
         /// <summary>Gets the description shown to the user.</summary>
