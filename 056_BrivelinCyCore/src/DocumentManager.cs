@@ -325,9 +325,17 @@ namespace Torvolio.CyCore
       /// </summary>
       internal void OnActiveViewFoilChanged(ViewEventArgs args)
       {
-         if (ActiveViewFoilChanged != null)
-            ActiveViewFoilChanged(args);
+         // A listener that sets a view's foil while it hears of a change (the document viewer
+         // makes a story current and puts the foil back) is not told of its own setting again.
+         if (ActiveViewFoilChanged != null && !activeViewFoilChanging)
+         {
+            activeViewFoilChanging = true;
+            try { ActiveViewFoilChanged(args); }
+            finally { activeViewFoilChanging = false; }
+         }
       }
+
+      private bool activeViewFoilChanging;
 
       /// <summary>
       /// Raise <see cref="ViewVisibilityChanged"/> event for a view shown or hidden outside the

@@ -310,11 +310,16 @@ namespace Torvolio.CyCore.V2D
 			{
 				return;
 			}
+			BFoil foil = null;
 			if (this.viewDocument == null)
 			{
+				// a document of the view's own, whose objects stand in its internal foil
 				this.viewDocument = new Document();
+				foil = new BFoilInternal(this.viewDocument, "Work", new WorkingPlane("Work"));
+				this.viewDocument.AddFoil(foil, true);
 			}
 			this.zoomControl = new ZoomControl(this);
+			this.zoomControl.ActiveFoil = foil;
 			this.Controls.Add(this.zoomControl);
 			this.viewMan = new ViewManTopView(this.viewDocument, null);
 			this.viewMap = this.viewMan.CreateViewMap(this.zoomControl) as ViewMap2D;
@@ -429,7 +434,7 @@ namespace Torvolio.CyCore.V2D
 				return;
 			}
 			EnsureView();
-			this.viewDocument.Insert(baseObject, null, Document.UndoMode.None);
+			this.viewDocument.Insert(baseObject, this.zoomControl.ActiveFoil, Document.UndoMode.None);
 			InvalidateView();
 		}
 

@@ -164,7 +164,8 @@ namespace Torvolio.CyMath.Geo2D
     }
 
     /// <summary>
-    /// Tells whether the outlines cross, one polygon lies inside the other, or they are apart.
+    /// Tells whether the outlines are apart or not: crossing outlines answer PolyInsidePoly as one lying inside
+    /// the other does (the callers, the wall intersector's joins, tell only these two apart).
     /// </summary>
     public static PolyRelationType RelationTwoPolygons(Poly2 a, Poly2 b)
     {
@@ -173,7 +174,7 @@ namespace Torvolio.CyMath.Geo2D
       if (!a.GetBBox().IntersectsBounds(b.GetBBox()))
         return PolyRelationType.PolyOutPoly;
       if (a.IsIntersecting(b))
-        return PolyRelationType.Overlap;
+        return PolyRelationType.PolyInsidePoly;
       if (b.IsPointInside(a.Points[0], true, true) || a.IsPointInside(b.Points[0], true, true))
         return PolyRelationType.PolyInsidePoly;
       return PolyRelationType.PolyOutPoly;

@@ -34,7 +34,7 @@ namespace Torvolio.PlugIns.PowerPlan
       /// <summary>
       /// liste von möglichen einbaupunkten
       /// </summary>
-      internal List<PowerZone> InstallationPoints;
+      internal List<PowerZone> InstallationPoints = new List<PowerZone>();
 
       /// <summary>
       /// stellt die elektrische symboleigenschaft dar

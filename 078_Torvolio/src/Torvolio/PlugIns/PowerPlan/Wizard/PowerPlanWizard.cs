@@ -893,7 +893,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             roomPreview.ZoomAll();
             roomPreview.Refresh();
             BaseObjectCollList symbolList           = new BaseObjectCollList(roomInfo.Symbols.ToArray());
-            roomPreview.Document.Insert(symbolList, null, Document.UndoMode.None);
+            roomPreview.Document.Insert(symbolList, roomPreview.Document.FoilInternal, Document.UndoMode.None);
             foreach (IBaseObject item in symbolList)
             {
                 ((BaseObject)item).Document         = roomPreview.Document;
@@ -959,6 +959,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             poly2                                       = room.Contour;
             roomInfo                                    = data.Rooms.Find(item => item.RoomGuid == broom.ObjectGuid);
             curType                                     = roomInfo.PowerEquipment;
+            if (curType.PowerSymbolProps == null)
+                curType.PowerSymbolProps                = new PowerSymbolProperties(data.CommonSymbolProps);
         }
         /// <summary>
         /// Copies the type's installation zones into the list used for snapping and wraps their

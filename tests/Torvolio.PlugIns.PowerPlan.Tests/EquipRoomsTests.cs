@@ -1,0 +1,114 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Infragistics.Win.UltraWinToolbars;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Model;
+using Torvolio.CyCore;
+using Torvolio.CyCore.PlugIn;
+using Torvolio.CyGUI.Base;
+using Torvolio.CyMath;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+using WallParts = Torvolio.PlugIns.ConstructionalParts.ResourceHelper;
+
+namespace Torvolio.PlugIns.PowerPlan.Tests
+{
+    /// <summary>The "Equip rooms" wizard on two rooms drawn with the wall tools in the program's window.</summary>
+    public class EquipRoomsTests
+    {
+        /// <summary>A tool of the constructional parts' category clicked as the window hands the click on: to the
+        /// handler of the "how" tool, with the id of the "what" tool it belongs to.</summary>
+        static void ClickWallTool(MDIParent window, string what, string how)
+        {
+            Hashtable categories = (Hashtable)typeof(MDIParent).GetField("categoriesById", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(window);
+            Guid howId = WallParts.GetGuid(how);
+            ToolsData howTool = categories.Values.OfType<CategoryToolsData>().SelectMany(c => All(c.CategoryTools)).First(t => t.ToolID == howId);
+            howTool.ToolClickHandler(CyApp.ActiveView, WallParts.GetGuid(what));
+        }
+
+        static IEnumerable<ToolsData> All(ToolsDataList tools)
+        {
+            foreach (ToolsData tool in tools ?? new ToolsDataList())
+            {
+                yield return tool;
+                foreach (ToolsData sub in All(tool.SubOrHowTools))
+                    yield return sub;
+            }
+        }
+
+        /// <summary>The text of a message box as the user reads it.</summary>
+        static string BoxText(Form box)
+        {
+            return box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic)?.GetValue(box) as string;
+        }
+
+        /// <summary>A new document with two rooms side by side: outer walls around 8 m x 5 m and an inner wall
+        /// across at x = 4, drawn with the wall tools ("multi two points") in the view File/New opens.</summary>
+        static BStory DrawTwoRooms(MDIParent window)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            ClickWallTool(window, "WallOuter", "WallHow1");
+            foreach (Vector2 p in new[] { new Vector2(0, 0), new Vector2(8, 0), new Vector2(8, 5), new Vector2(0, 5), new Vector2(0, 0) })
+                ProgramWindow.Point(p.x, p.y);
+            CyApp.ActiveDocument.ToolStack.AbortAllTools();
+            ClickWallTool(window, "WallNotCarryingInner", "WallHow1");
+            ProgramWindow.Point(4, 0);
+            ProgramWindow.Point(4, 5);
+            CyApp.ActiveDocument.ToolStack.AbortAllTools();
+            return AECManager.GetEnvironment(CyApp.ActiveDocument).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
+        }
+
+        /// <summary>The walls close two rooms. "Equip rooms" clicked in the view File/New opens (not a plan view)
+        /// says that rooms are equipped in a 2D top view; in a new 2D view (Window) the wizard lists both rooms,
+        /// the user checks them and finishes, and each room gets the default equipment of a room type the
+        /// equipment file does not name (of the shipped power items: a socket, a switch and a ceiling lamp), placed
+        /// inside it on the story's power symbol foil.</summary>
+        [Fact]
+        public void WizardEquipsTwoDrawnRooms()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = DrawTwoRooms(window);
+                List<BRoom> rooms = story.Rooms.Cast<BRoom>().ToList();
+                Assert.Equal(2, rooms.Count);
+                ToolBase equip = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager.Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Equip rooms");
+
+                List<string> said = new List<string>();
+                ProgramWindow.Answering(box => { said.Add(BoxText(box)); return ProgramWindow.Confirm(box); }, () => window.InvokeToolClickEvent(equip.Key));
+                Assert.Equal(new[] { "The rooms can only be equipped in a 2D top view." }, said);
+
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                List<string> listed = new List<string>();
+                ProgramWindow.Answering(form =>
+                {
+                    TreeView tree = ProgramWindow.AllControls(form).OfType<TreeView>().Single();
+                    foreach (TreeNode room in tree.Nodes.Cast<TreeNode>().SelectMany(b => b.Nodes.Cast<TreeNode>()).SelectMany(s => s.Nodes.Cast<TreeNode>()))
+                    {
+                        listed.Add(room.Text);
+                        room.Checked = true;
+                    }
+                    return ((CyWizard)form).btnNext;
+                }, () => window.InvokeToolClickEvent(equip.Key));
+                Assert.Equal(rooms.Select(r => r.Props.ObjectName).OrderBy(n => n), listed.OrderBy(n => n));
+
+                List<PowerSymbol> symbols = CyApp.ActiveDocument.FindBaseObjectsByType<PowerSymbol>(true);
+                foreach (BRoom room in rooms)
+                {
+                    List<PowerSymbol> inRoom = symbols.Where(s => s.ReferencedGuids.Contains(room.ObjectGuid)).ToList();
+                    Assert.Equal(new[] { PowerSymbolType.Socket1, PowerSymbolType.Lamp, PowerSymbolType.Switch }.OrderBy(t => t), inRoom.Select(s => s.PowerSymbolType).OrderBy(t => t));
+                    Assert.All(inRoom, s => Assert.True(room.Contour.IsPointInside(new Vector2(s.Transformation.ExtractTranslate())), s.PowerSymbolType + " outside " + room.Props.ObjectName));
+                    Assert.All(inRoom, s => Assert.IsType<BFoilPowerSymbols>(s.Foil));
+                }
+                Assert.Equal(6, symbols.Count);
+            });
+        }
+    }
+}
