@@ -305,6 +305,12 @@ namespace Torvolio.CyCore
 				BaseObject baseObject = item as BaseObject;
 				if (baseObject != null)
 				{
+					// the objects of this foil leave its views and its list (Document.Remove hands them here)
+					if (baseObject.Foil == this && this.BaseObjectList.Contains(baseObject))
+					{
+						this.Document?.ViewManRemove(baseObject, false);
+						this.RemoveBaseObject(baseObject);
+					}
 					baseObject.FinalizeRemove(true, this);
 				}
 			}

@@ -48,6 +48,29 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
             return box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic)?.GetValue(box) as string;
         }
 
+        /// <summary>Starts the wizard as a user clicks "Equip rooms", checks every room it lists and finishes;
+        /// returns the rooms listed.</summary>
+        static List<string> EquipAllRooms(MDIParent window, ToolBase equip)
+        {
+            List<string> listed = new List<string>();
+            ProgramWindow.Answering(form =>
+            {
+                TreeView tree = ProgramWindow.AllControls(form).OfType<TreeView>().Single();
+                foreach (TreeNode room in tree.Nodes.Cast<TreeNode>().SelectMany(b => b.Nodes.Cast<TreeNode>()).SelectMany(s => s.Nodes.Cast<TreeNode>()))
+                {
+                    listed.Add(room.Text);
+                    room.Checked = true;
+                }
+                return ((CyWizard)form).btnNext;
+            }, () => window.InvokeToolClickEvent(equip.Key));
+            return listed;
+        }
+
+        static ToolBase EquipTool(MDIParent window)
+        {
+            return window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager.Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Equip rooms");
+        }
+
         /// <summary>A new document with two rooms side by side: outer walls around 8 m x 5 m and an inner wall
         /// across at x = 4, drawn with the wall tools ("multi two points") in the view File/New opens.</summary>
         static BStory DrawTwoRooms(MDIParent window)
@@ -77,8 +100,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                 BStory story = DrawTwoRooms(window);
                 List<BRoom> rooms = story.Rooms.Cast<BRoom>().ToList();
                 Assert.Equal(2, rooms.Count);
-                ToolBase equip = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager.Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Equip rooms");
+                ToolBase equip = EquipTool(window);
 
                 List<string> said = new List<string>();
                 ProgramWindow.Answering(box => { said.Add(BoxText(box)); return ProgramWindow.Confirm(box); }, () => window.InvokeToolClickEvent(equip.Key));
@@ -86,17 +108,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
 
                 window.InvokeToolClickEvent("New2DView");
                 System.Windows.Forms.Application.DoEvents();
-                List<string> listed = new List<string>();
-                ProgramWindow.Answering(form =>
-                {
-                    TreeView tree = ProgramWindow.AllControls(form).OfType<TreeView>().Single();
-                    foreach (TreeNode room in tree.Nodes.Cast<TreeNode>().SelectMany(b => b.Nodes.Cast<TreeNode>()).SelectMany(s => s.Nodes.Cast<TreeNode>()))
-                    {
-                        listed.Add(room.Text);
-                        room.Checked = true;
-                    }
-                    return ((CyWizard)form).btnNext;
-                }, () => window.InvokeToolClickEvent(equip.Key));
+                List<string> listed = EquipAllRooms(window, equip);
                 Assert.Equal(rooms.Select(r => r.Props.ObjectName).OrderBy(n => n), listed.OrderBy(n => n));
 
                 List<PowerSymbol> symbols = CyApp.ActiveDocument.FindBaseObjectsByType<PowerSymbol>(true);
@@ -108,6 +120,44 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
                     Assert.All(inRoom, s => Assert.IsType<BFoilPowerSymbols>(s.Foil));
                 }
                 Assert.Equal(6, symbols.Count);
+            });
+        }
+
+        /// <summary>A plan view that hides floors (its visibility of types) still lists both rooms in the wizard,
+        /// and each is equipped as the user checks it.</summary>
+        [Fact]
+        public void RoomsWhoseFloorsThePlanHidesAreEquipped()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = DrawTwoRooms(window);
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                ViewMan plan = CyApp.ActiveView.ViewMap.ViewMan;
+                plan.ViewVisibilities.SetBaseObjectTypeInvisible(typeof(Torvolio.CaltaRa.Elements.BaseFloor));
+                plan.AdjustVisibility();
+
+                Assert.Equal(2, EquipAllRooms(window, EquipTool(window)).Count);
+                List<PowerSymbol> symbols = CyApp.ActiveDocument.FindBaseObjectsByType<PowerSymbol>(true);
+                Assert.All(story.Rooms.Cast<BRoom>(), room => Assert.Equal(3, symbols.Count(s => s.ReferencedGuids.Contains(room.ObjectGuid))));
+            });
+        }
+
+        /// <summary>The wizard run again on equipped rooms and finished replaces each room's symbols (the rooms
+        /// start checked, the one shown is rebuilt): each room keeps one set.</summary>
+        [Fact]
+        public void EquippingAgainKeepsOneSetPerRoom()
+        {
+            ProgramWindow.Run(window =>
+            {
+                BStory story = DrawTwoRooms(window);
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                EquipAllRooms(window, EquipTool(window));
+                ProgramWindow.Answering(form => ((CyWizard)form).btnNext, () => window.InvokeToolClickEvent(EquipTool(window).Key));
+
+                List<PowerSymbol> symbols = CyApp.ActiveDocument.FindBaseObjectsByType<PowerSymbol>(true);
+                Assert.All(story.Rooms.Cast<BRoom>(), room => Assert.Equal(3, symbols.Count(s => s.ReferencedGuids.Contains(room.ObjectGuid))));
             });
         }
     }

@@ -1421,6 +1421,11 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                         }
                     }
                 }
+                // Rooms the tree lists whose floor and text the plan view does not show (hidden types)
+                // get their plain preview too, as each listed room is selected and equipped.
+                foreach (TreeNode roomNode in tree.Nodes.Cast<TreeNode>().SelectMany(b => b.Nodes.Cast<TreeNode>()).SelectMany(s => s.Nodes.Cast<TreeNode>()))
+                    if (roomNode.Tag is BRoom listedRoom && data.Rooms.Find(item => item.RoomGuid == listedRoom.ObjectGuid) == null)
+                        addRoomInfo(listedRoom);
                 tree.ExpandAll();
                 foreach (PowerEquipmentType type in PowerPlan.equipmentTypes)
                     cboTypes.Items.Add(type.Description);
