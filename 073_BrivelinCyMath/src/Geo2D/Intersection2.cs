@@ -45,10 +45,8 @@ namespace Torvolio.CyMath.Geo2D
     {
       /// <summary>Apart, neither overlapping nor inside each other.</summary>
       PolyOutPoly = 0,
-      /// <summary>One polygon lies inside the other.</summary>
+      /// <summary>Not apart: one polygon lies inside the other or their outlines cross.</summary>
       PolyInsidePoly = 1,
-      /// <summary>The outlines cross.</summary>
-      Overlap = 2,
       None = PolyOutPoly,
       NonOverLap = PolyOutPoly,
     }
