@@ -45,10 +45,8 @@ namespace Torvolio.CyMath.Geo2D
     {
       /// <summary>Apart, neither overlapping nor inside each other.</summary>
       PolyOutPoly = 0,
-      /// <summary>One polygon lies inside the other.</summary>
+      /// <summary>Not apart: one polygon lies inside the other or their outlines cross.</summary>
       PolyInsidePoly = 1,
-      /// <summary>The outlines cross.</summary>
-      Overlap = 2,
       None = PolyOutPoly,
       NonOverLap = PolyOutPoly,
     }
@@ -164,7 +162,8 @@ namespace Torvolio.CyMath.Geo2D
     }
 
     /// <summary>
-    /// Tells whether the outlines cross, one polygon lies inside the other, or they are apart.
+    /// Tells whether the outlines are apart or not: crossing outlines answer PolyInsidePoly as one lying inside
+    /// the other does (the callers, the wall intersector's joins, tell only these two apart).
     /// </summary>
     public static PolyRelationType RelationTwoPolygons(Poly2 a, Poly2 b)
     {
@@ -173,7 +172,7 @@ namespace Torvolio.CyMath.Geo2D
       if (!a.GetBBox().IntersectsBounds(b.GetBBox()))
         return PolyRelationType.PolyOutPoly;
       if (a.IsIntersecting(b))
-        return PolyRelationType.Overlap;
+        return PolyRelationType.PolyInsidePoly;
       if (b.IsPointInside(a.Points[0], true, true) || a.IsPointInside(b.Points[0], true, true))
         return PolyRelationType.PolyInsidePoly;
       return PolyRelationType.PolyOutPoly;

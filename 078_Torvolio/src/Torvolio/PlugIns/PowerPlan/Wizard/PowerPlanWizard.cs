@@ -893,7 +893,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             roomPreview.ZoomAll();
             roomPreview.Refresh();
             BaseObjectCollList symbolList           = new BaseObjectCollList(roomInfo.Symbols.ToArray());
-            roomPreview.Document.Insert(symbolList, null, Document.UndoMode.None);
+            roomPreview.Document.Insert(symbolList, roomPreview.Document.FoilInternal, Document.UndoMode.None);
             foreach (IBaseObject item in symbolList)
             {
                 ((BaseObject)item).Document         = roomPreview.Document;
@@ -959,6 +959,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             poly2                                       = room.Contour;
             roomInfo                                    = data.Rooms.Find(item => item.RoomGuid == broom.ObjectGuid);
             curType                                     = roomInfo.PowerEquipment;
+            if (curType.PowerSymbolProps == null)
+                curType.PowerSymbolProps                = new PowerSymbolProperties(data.CommonSymbolProps);
         }
         /// <summary>
         /// Copies the type's installation zones into the list used for snapping and wraps their
@@ -1419,6 +1421,11 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                         }
                     }
                 }
+                // Rooms the tree lists whose floor and text the plan view does not show (hidden types)
+                // get their plain preview too, as each listed room is selected and equipped.
+                foreach (TreeNode roomNode in tree.Nodes.Cast<TreeNode>().SelectMany(b => b.Nodes.Cast<TreeNode>()).SelectMany(s => s.Nodes.Cast<TreeNode>()))
+                    if (roomNode.Tag is BRoom listedRoom && data.Rooms.Find(item => item.RoomGuid == listedRoom.ObjectGuid) == null)
+                        addRoomInfo(listedRoom);
                 tree.ExpandAll();
                 foreach (PowerEquipmentType type in PowerPlan.equipmentTypes)
                     cboTypes.Items.Add(type.Description);
