@@ -169,12 +169,12 @@ namespace Torvolio.ZenlaFen
         }
 
         /// <summary>
-        /// The kinds the window shows as a popup menu of their sub tools: PopUpMenu, and the category tool
-        /// SimpleToolObject.
+        /// The kinds the window shows as a popup menu of their sub tools: PopUpMenu, the category tool
+        /// SimpleToolObject, and DropDown (the Torvolio window takes it as a popup).
         /// </summary>
         private static bool IsPopUpMenu(ToolsData.TypeOfTool kind)
         {
-            return kind == ToolsData.TypeOfTool.PopUpMenu || kind == ToolsData.TypeOfTool.SimpleToolObject;
+            return kind == ToolsData.TypeOfTool.PopUpMenu || kind == ToolsData.TypeOfTool.SimpleToolObject || kind == ToolsData.TypeOfTool.DropDown;
         }
 
 

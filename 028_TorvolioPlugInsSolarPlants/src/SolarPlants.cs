@@ -351,6 +351,26 @@ namespace Torvolio.PlugIns.SolarPlants
             plugInHost.RibbonTabAddExistingTool(tlRefurbishmentGroup.ToolID.ToString(),
                 ApplicationRibbonTabs.Home.ToString(), rgSolarPlants.GroupId);
 
+            // The solar category (the flat roof's image): the areas on a flat roof, their holes, the module grids laid
+            // on them and the grid origin. As with the roof's holes, each entry acts for its group's id, which the
+            // window hands it.
+            ctRoof.CategoryTools.Add(FlatRoofTool(Guids.ToolArea, Strings.strFlatRoofArea, icSolarAreaImage, null,
+                FlatRoofTool(Guids.ToolHowAreaRectangle, Strings.strToolHowRectangle, icSolarPlantMatrix, AreaRectangle_ToolClick),
+                FlatRoofTool(Guids.ToolHowAreaPolygon, Strings.strToolHowPolygon, icHoleShapeImage, AreaPolygon_ToolClick),
+                FlatRoofTool(Guids.ToolHowChooseOutline, Strings.strToolHowChooseOutline, icChooseOutline, AreaContour_ToolClick),
+                FlatRoofTool(Guids.ToolHowChoosePoly, Strings.strToolHowChoosePoly, icChoosePoly, AreaPoly_ToolClick)));
+            ctRoof.CategoryTools.Add(FlatRoofTool(Guids.ToolAreaHole, Strings.strSolarPlantHoleToolName, icSolarAreaHole, null,
+                FlatRoofTool(Guids.ToolHowHoleRectangleFlat, Strings.strToolHowRectangle, icSolarPlantMatrix, AreaHoleRectangle_ToolClick),
+                FlatRoofTool(Guids.ToolHowHolePolygonFlat, Strings.strToolHowPolygon, icHoleShapeImage, AreaHolePolygon_ToolClick),
+                FlatRoofTool(Guids.ToolHowHoleRemoveFlat, Strings.strToolHowRemove, icRemoveImage, AreaHoleRemove_ToolClick)));
+            ctRoof.CategoryTools.Add(FlatRoofTool(Guids.ToolSetGrid, Strings.strToolSetGrid, icSetGrid, null,
+                FlatRoofTool(Guids.ToolModule0, Strings.strModule0, icModuleSingle, SetGridStandard_ToolClick),
+                FlatRoofTool(Guids.ToolModule1, Strings.strModule1, icModuleDouble, SetGridOpposed_ToolClick),
+                FlatRoofTool(Guids.ToolHowModuleRemove, Strings.strToolHowRemoveModule, icRemoveImage, SetGridRemove_ToolClick)));
+            ctRoof.CategoryTools.Add(FlatRoofTool(Guids.SetOrigin, Strings.strToolPlantSetOrigin, icSetOrigin, POI_SelectRoof_ToolClick));
+            ctRoof.CategoryTools.Add(FlatRoofTool(Guids.RotateOrigin, Strings.strToolPlantRotate, icRotateOrigin, POI_SelectPOI_ToolClick));
+            plugInHost.CategoryAddTools(ctRoof);
+
             ToolsData tlModulesOnOff = new ToolsData(new Guid(Guids.ModulesOnOff));
             tlModulesOnOff.ToolName = Strings.strModulesOnOff;
             tlModulesOnOff.ToolType = ToolsData.TypeOfTool.Tool;
@@ -392,6 +412,15 @@ namespace Torvolio.PlugIns.SolarPlants
             tlbtlTabItem.Control.Enter += Control_Enter;
             tlbtlTabItem.Control.VisibleChanged += Control_VisibleChanged;
             BaseProperties.AddingDialogPages += BaseProperties_AddingDialogPages;
+        }
+
+        /// <summary>A drop-down tool of the solar category with its entries.</summary>
+        private static ToolsData FlatRoofTool(string id, string name, int image, ToolClickEventHandler handler, params ToolsData[] entries)
+        {
+            ToolsData tool = new ToolsData(new Guid(id)) { ToolType = ToolsData.TypeOfTool.DropDown, ToolName = name, ToolTipText = name, ToolImageIndex = image, ToolClickHandler = handler };
+            if (entries.Length > 0)
+                tool.SubOrHowTools = new ToolsDataList(entries);
+            return tool;
         }
 
         private void Ribbon_Evaluation_CLick(IView view, Guid guidtool)

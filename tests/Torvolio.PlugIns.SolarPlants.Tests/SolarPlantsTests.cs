@@ -1,14 +1,15 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
-using Torvolio.CyCore.PlugIn;
 using Torvolio.CyCore.Tools;
-using Torvolio.CyPlugIn;
+using Torvolio.PlugIns.SolarPlants.Flat;
+using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
+using Torvolio.CyMath;
 using Torvolio.Tests;
+using Torvolio.ZenlaFen;
 using Xunit;
 using CyApp = Torvolio.CyCore.Application;
 
@@ -16,6 +17,20 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
 {
     public class SolarPlantsTests
     {
+        const string RoofCategory = "be556621-0999-4459-87d1-b2b834912d68", OnRoof = "4d4e054d-7c30-5d4a-ad9a-2b0dd9ee38e3",
+            OnRoofHow = "721a0c2f-11dc-5993-8c87-b5aeca32d2fe", Evaluation = "500023ba-d15b-4f2d-a097-b9cb6f473520",
+            SolarCategory = "ce8dd134-87eb-5c2f-92a7-af3b8f2c0a30", AreaRectangle = "fd0c97b8-e599-5d2e-bfa8-6774bba6e7fb",
+            GridStandard = "6b909ab9-db41-5f31-9957-c216388b8e15", InsertRoof = "56c000f1-aa5e-424f-8d23-2e0c7e879532";
+
+        /// <summary>The mouse moved to a point of the plan in the view and clicked there, as a user does.</summary>
+        static void ClickAt(View2D view, double x, double y)
+        {
+            ViewMap2D map = (ViewMap2D)view.ViewMap;
+            System.Drawing.Point p = map.ViewManCtoDC(map.WCtoViewManG(new Vector3(x, y, 0)));
+            ProgramWindow.Mouse(view, "MouseMove", p.X, p.Y, MouseButtons.None);
+            ProgramWindow.Click(view, p.X, p.Y);
+        }
+
         /// <summary>The value a yield dialog shows in the numeric field of the given name.</summary>
         static string Shown(Form form, string field)
         {
@@ -23,17 +38,11 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             return ProgramWindow.AllControls(editor).OfType<TextBox>().Single().Text;
         }
 
-        /// <summary>A handler of the plug-in object the host created, of the given plug-in type.</summary>
-        static MethodInfo Handler(string plugIn, string name)
-        {
-            Type type = CyPlugInHost.PlugIns.Cast<PlugInData>().Select(d => d.PlugIn.GetType()).Single(t => t.FullName == plugIn);
-            return type.GetMethod(name, BindingFlags.NonPublic | BindingFlags.Static);
-        }
-
-        /// <summary>On a new document's hipped roof over a 10 m x 8 m plan (drawn with the roof plug-in's rectangle
-        /// tool), the "On roof" tool places nothing beside the roof and fills the roof surface the user clicks with
-        /// solar modules (the default module of the module articles, 300 Wp); the evaluation tool then shows their
-        /// number, their peak power and the energy a year the code computes for them.</summary>
+        /// <summary>On a new document's hipped roof over a 10 m x 8 m plan (the roof category's "Insert roof shape", its
+        /// rectangle), the user opens the "On roof" drop-down of the roof category and picks its entry; the tool started
+        /// places nothing beside the roof and fills the roof surface the user clicks with solar modules (the default
+        /// module of the module articles, 300 Wp); the evaluation tool then shows their number, their peak power and
+        /// the energy a year the code computes for them.</summary>
         [Fact]
         public void OnRoofToolPlacesModulesOnTheRoofAndTheirYieldIsShown()
         {
@@ -41,14 +50,13 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             {
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
                 Document doc = CyApp.ActiveDocument;
-                // The window gives the roof plug-in's tools (their kind) no button yet, and passes no tool id to the
-                // solar tool's handler: both are started by the handlers of their buttons, on the plug-in objects.
-                Handler("Torvolio.PlugIns.RoofConstruction.RoofConstruction", "OnHowRoofRect").Invoke(null, new object[] { CyApp.ActiveView, Guid.Empty });
+                window.InvokeToolClickEvent(RoofCategory);
+                window.InvokeToolClickEvent(InsertRoof);
                 Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
                 ProgramWindow.Answering("OK", () => Assert.Equal(Tool.Result.Done, ProgramWindow.Point(10, 8)));
 
-                Handler("Torvolio.PlugIns.SolarPlants.SolarPlants", "SolarPlantRoof_ToolClick")
-                    .Invoke(null, new object[] { CyApp.ActiveView, new Guid("{4D4E054D-7C30-5D4A-AD9A-2B0DD9EE38E3}") });
+                window.InvokeToolClickEvent(OnRoof);
+                window.InvokeToolClickEvent(OnRoofHow);
                 // a click beside the roof places nothing, and the tool goes on
                 Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(20, 20));
                 Assert.Empty(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
@@ -64,9 +72,58 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                     peak = Shown(form, "numSumPeakPower");
                     energy = Shown(form, "numEnergyPerYear");
                     return ProgramWindow.Confirm(form);
-                }, () => window.InvokeToolClickEvent("500023ba-d15b-4f2d-a097-b9cb6f473520"));
+                }, () => window.InvokeToolClickEvent(Evaluation));
                 Assert.Equal(count.ToString(), modules);
                 Assert.Equal((count * 300.0).ToString("0.00"), peak);
+                Assert.True(double.Parse(energy) > 0);
+            });
+        }
+
+        /// <summary>On a flat roof in the plan view: the solar category's area drop-down, its rectangle entry (the
+        /// plane first, then two corners clicked) places a solar area of about 10 m x 6 m; the module grid
+        /// drop-down's single row entry (a click beside the area chooses nothing, a click on its edge chooses it, the
+        /// area's dialog is confirmed, a click sets the grid's origin) lays modules on it; the evaluation tool shows
+        /// their number, their peak power and the energy a year the code computes.</summary>
+        [Fact]
+        public void FlatRoofAreaGetsAModuleGridAndItsYieldIsShown()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = CyApp.ActiveDocument;
+                window.InvokeToolClickEvent("New2DView");
+                View2D view = (View2D)window.ActiveMdiChild;
+                for (int i = 0; i < 6; i++)
+                    window.InvokeToolClickEvent("ZoomOut");
+
+                window.InvokeToolClickEvent(SolarCategory);
+                window.InvokeToolClickEvent(AreaRectangle);
+                ClickAt(view, 1, 1);
+                ClickAt(view, 1, 1);
+                ClickAt(view, 11, 7);
+                BaseSolarArea area = Assert.Single(doc.FindBaseObjectsByType<BaseSolarArea>(false, null));
+                Assert.InRange(area.Props.Contour.Contours[0].Area, 58.0, 62.0);
+
+                window.InvokeToolClickEvent(GridStandard);
+                ClickAt(view, 20, 20);
+                Assert.IsType<ToolChooseObject>(doc.ToolStack.Peek());
+                ClickAt(view, 6, area.Props.Contour.Contours[0].GetBBox().min.y);
+                List<string> dialogs = ProgramWindow.Answering(form => ProgramWindow.Confirm(form), () => ClickAt(view, 1.5, 1.5));
+                Assert.Single(dialogs);
+                Assert.Null(doc.ToolStack.Peek());
+
+                int count = area.Props.Grid.ModuleCntCommon;
+                Assert.True(count > 0);
+                string modules = null, peak = null, energy = null;
+                ProgramWindow.Answering(form =>
+                {
+                    modules = Shown(form, "numNumberOfModules");
+                    peak = Shown(form, "numSumPeakPower");
+                    energy = Shown(form, "numEnergyPerYear");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent(Evaluation));
+                Assert.Equal(count.ToString(), modules);
+                Assert.Equal((count * ((GenericFlatProperties)area.Properties.GetTypedObject(typeof(GenericFlatProperties))).PeakPower).ToString("0.00"), peak);
                 Assert.True(double.Parse(energy) > 0);
             });
         }
@@ -88,7 +145,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                     energy = Shown(form, "numEnergyPerYear");
                     peak = Shown(form, "numSumPeakPower");
                     return ProgramWindow.Confirm(form);
-                }, () => window.InvokeToolClickEvent("500023ba-d15b-4f2d-a097-b9cb6f473520"));
+                }, () => window.InvokeToolClickEvent(Evaluation));
 
                 Assert.Single(shown);
                 Assert.Equal("0", modules);

@@ -12,12 +12,16 @@ namespace Torvolio.CyCore.Tools
 	/// that answers other than GoOn is taken off the stack (a Done to a point only when the tool's
 	/// MouseDownResult agrees, see HandlePoint), and the tool under it gets the result
 	/// (a point or an object of a nested point-construction tool) and becomes active again. An
-	/// exclusive tool ends all running tools when it is pushed; a nestable tool runs on top of them.
+	/// exclusive tool ends all running tools when it is pushed (not the tool pushed right before it to wait
+	/// for its result); a nestable tool runs on top of them.
 	/// </summary>
 	public class ToolStack
 	{
 		private readonly Document document;
 		private readonly List<Tool> tools;
+		// A tool pushed without abortExclusive, until the next push or point: the tool pushed right after it (a
+		// chooser handing it a plane or an object) runs on top of it even when exclusive.
+		private Tool waiting;
 
 		public ToolStack(Document document)
 		{
@@ -64,10 +68,11 @@ namespace Torvolio.CyCore.Tools
 				throw new BaseArgumentNullException("tool");
 			}
 
-			if (abortExclusive && tool.ExclusivityMode == Tool.ExclusiveMode.Exclusive)
+			if (abortExclusive && tool.ExclusivityMode == Tool.ExclusiveMode.Exclusive && this.waiting != this.Peek())
 			{
 				this.AbortAllTools();
 			}
+			this.waiting = abortExclusive ? null : tool;
 
 			Tool current = this.Peek();
 			if (current != null)
@@ -164,6 +169,7 @@ namespace Torvolio.CyCore.Tools
 		/// </summary>
 		public Tool.Result HandlePoint(Tool tool, Tool.Result result)
 		{
+			this.waiting = null;
 			if (result == Tool.Result.Done && tool != null && tool.MouseDownResult() == Tool.Result.GoOn)
 			{
 				return result;

@@ -1011,6 +1011,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                         m_solarModul1      = SceneManager.LoadSceneNode(strModul);
                         m_solarModul1.HardCenterObject();
                         GenericFlatOpposedElement.m_objectMatrix	= SolarPlants.GetObjectMatrix(m_solarModul1);
+                        GenericFlatOpposedElement.moduleOutline2D      = SolarPlants.RetrieveV2dObjects(m_solarModul1);
                         GenericFlatOpposedElement.moduleCacheName      = strModul;
                     }//? (exist file)
                 }//? (not null)

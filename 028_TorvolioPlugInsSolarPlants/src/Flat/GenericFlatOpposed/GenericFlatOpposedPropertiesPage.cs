@@ -657,6 +657,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
         {
         }
         #endregion
+        public GenericFlatOpposedPropertiesPage()
+        {
+            InitializeComponent();
+        }
+
         #region Dispose
 
 

@@ -781,6 +781,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
                                 }
                             }
                             depth = extend.z;
+                            // the rows' 2D module outline, of the module as it is scaled
+                            GenericFlatElement.moduleReplacement2D = SolarPlants.RetrieveV2dObjects(_solarModule);
                         }
 
                         if (_moduleOrientation == eModulOrientation.horizontal)

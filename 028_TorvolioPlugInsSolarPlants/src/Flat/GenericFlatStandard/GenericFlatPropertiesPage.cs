@@ -74,6 +74,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 		#endregion
 
 		#region Constructor, Destructor
+		public GenericFlatPropertiesPage()
+		{
+			InitializeComponent();
+		}
+
 		#region Method override Dispose()
 		/// <summary>
 		/// Освобождение ресурсов, занятых компонентами

@@ -655,10 +655,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
         #endregion
 
         /// <summary>
-        /// Returns the stored array itself, not a copy; it is null until RebuildGrid has built a
-        /// grid.
+        /// The row distances: the stored array itself, not a copy; it is null until RebuildGrid has
+        /// built a grid.
         /// </summary>
-        internal virtual double[] GetRowDistances()
+        internal override double[] GetSpecialValues()
         {
             return rowDistances;
         }
