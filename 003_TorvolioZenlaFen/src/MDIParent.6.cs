@@ -237,12 +237,12 @@ namespace Torvolio.ZenlaFen
         }
 
         /// <summary>
-        /// The kinds the window shows as a popup menu of their sub tools: the menu kinds, and the category tool
-        /// SimpleToolObject.
+        /// The kinds the window shows as a popup menu of their sub tools: the menu kinds, the category tool
+        /// SimpleToolObject, and DropDown (the Torvolio window takes it as a popup).
         /// </summary>
         private static bool IsPopUpMenu(ToolsData.TypeOfTool kind)
         {
-            return IsMenu(kind) || kind == ToolsData.TypeOfTool.SimpleToolObject;
+            return IsMenu(kind) || kind == ToolsData.TypeOfTool.SimpleToolObject || kind == ToolsData.TypeOfTool.DropDown;
         }
 
 

@@ -44,8 +44,7 @@ namespace Torvolio.ZenlaFen.Tests
         }
 
         /// <summary>Every tool of the plug-ins' categories, and every sub and how tool of them, gets a tool in the
-        /// window, whatever kind the plug-in gives it (but the solar plug-in's DropDown groups, which the window does
-        /// not make yet).</summary>
+        /// window, whatever kind the plug-in gives it.</summary>
         [Fact]
         public void EveryCategoryToolGetsATool()
         {
@@ -54,7 +53,7 @@ namespace Torvolio.ZenlaFen.Tests
                 UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 var categories = (System.Collections.Hashtable)typeof(MDIParent).GetField("categoriesById", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(window);
                 List<string> missing = categories.Values.OfType<CategoryToolsData>().SelectMany(c => All(c.CategoryTools))
-                    .Where(t => t.ToolType != ToolsData.TypeOfTool.DropDown && !toolbars.Tools.Exists(t.ToolID.ToString())).Select(t => t.ToolName + " (" + t.ToolType + ")").ToList();
+                    .Where(t => !toolbars.Tools.Exists(t.ToolID.ToString())).Select(t => t.ToolName + " (" + t.ToolType + ")").ToList();
                 Assert.Empty(missing);
             });
         }
