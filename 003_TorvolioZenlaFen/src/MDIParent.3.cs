@@ -42,7 +42,7 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref fileMenuEntries);
           if (this.mainToolbar.Tools["FileMenu"] is PopupMenuTool p)
           { 
-            if (menuEntry.SubCategory == SubMenuCategories.FileNew)
+            if (menuEntry.SubCategory == SubMenuCategories.FileNew || menuEntry.SubCategory == SubMenuCategories.ToolsPlugIns)
             {
               p_popupMenu         = p;
               // Count includes sub-entry keys, so the group separator goes on the first
@@ -63,7 +63,7 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref viewMenuEntries);
           if (this.mainToolbar.Tools["ViewMenu"] is PopupMenuTool pv)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.ViewForms)
+            if (menuEntry.SubCategory == SubMenuCategories.ViewForms || menuEntry.SubCategory == SubMenuCategories.ViewOther)
             {
               p_popupMenu       = pv;
               p_addFirstInGroup = viewMenuEntries.Count == 1;
@@ -125,11 +125,19 @@ namespace Torvolio.ZenlaFen
               p_popupMenu = pm.Tools["CNC"] as PopupMenuTool;
           }
         break;
+        case MenuCategories.Tools:
+        case MenuCategories.PlugIns:
+          RegisterMenuEntry(menuEntry, ref toolsMenuEntries);
+          if (menuEntry.SubCategory == SubMenuCategories.ToolsPlugIns && this.mainToolbar.Tools["ToolsMenu"] is PopupMenuTool pt)
+            p_popupMenu = pt.Tools["PlugIns"] as PopupMenuTool;
+        break;
+        // the window's Help menu is its information menu: plug-in help and web links go there
         case MenuCategories.Help:
+        case MenuCategories.Information:
           RegisterMenuEntry(menuEntry, ref helpMenuEntries);
           if (this.mainToolbar.Tools["HelpMenu"] is PopupMenuTool ph)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.Help)
+            if (menuEntry.SubCategory == SubMenuCategories.Help || menuEntry.SubCategory == SubMenuCategories.HelpPlugIn || menuEntry.SubCategory == SubMenuCategories.InfoWebLinks)
             {
               p_popupMenu       = ph;
               p_addFirstInGroup = helpMenuEntries.Count == 1;

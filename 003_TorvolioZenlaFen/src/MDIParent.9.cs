@@ -558,6 +558,12 @@ namespace Torvolio.ZenlaFen
                         return false;
                     plugInMenuEntry = this.fileMenuEntries.GetByKey(toolKey) as PlugInMenuEntry;
                 }
+                else if (owningMenu.Key == "ToolsMenu")
+                {
+                    if (this.toolsMenuEntries == null)
+                        return false;
+                    plugInMenuEntry = this.toolsMenuEntries.GetByKey(toolKey) as PlugInMenuEntry;
+                }
                 else if (owningMenu.Key == "ViewMenu")
                 {
                     if (this.viewMenuEntries == null)

@@ -411,6 +411,17 @@ namespace Torvolio.ZenlaFen
                 this.toolbarsManager.Tools.Add(tool);
             }
             {
+                var tool = new PopupMenuTool("PlugIns");
+                tool.SharedPropsInternal.Caption = "Plug-ins";
+                tool.SharedPropsInternal.Enabled = false;
+                this.toolbarsManager.Tools.Add(tool);
+            }
+            {
+                var tool = new PopupMenuTool("ToolsMenu");
+                tool.SharedPropsInternal.Caption = "&Tools";
+                this.toolbarsManager.Tools.Add(tool);
+            }
+            {
                 var tool = new PopupMenuTool("WindowMenu");
                 tool.SharedPropsInternal.Caption = "&Window";
                 this.toolbarsManager.Tools.Add(tool);
@@ -1244,6 +1255,10 @@ namespace Torvolio.ZenlaFen
                 menu.Tools.AddTool("CNC");
             }
             {
+                var menu = (PopupMenuTool)this.toolbarsManager.Tools["ToolsMenu"];
+                menu.Tools.AddTool("PlugIns");
+            }
+            {
                 var menu = (PopupMenuTool)this.toolbarsManager.Tools["WindowMenu"];
                 menu.Tools.AddTool("New2DView");
                 menu.Tools.AddTool("New3DView");
@@ -1326,6 +1341,7 @@ namespace Torvolio.ZenlaFen
             this.mainToolbar.Tools.AddTool("ViewMenu");
             this.mainToolbar.Tools.AddTool("Settings");
             this.mainToolbar.Tools.AddTool("OutputMenu");
+            this.mainToolbar.Tools.AddTool("ToolsMenu");
             this.mainToolbar.Tools.AddTool("WindowMenu");
             this.mainToolbar.Tools.AddTool("HelpMenu");
             this.mainMenubar = new UltraToolbar("PlugInMenubar");

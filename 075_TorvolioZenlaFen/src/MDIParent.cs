@@ -100,6 +100,7 @@ namespace Torvolio.ZenlaFen
         private Torvolio.CyCore.Collections.StringObjectDictionary settingsMenuEntries;
         private Torvolio.CyCore.Collections.StringObjectDictionary outputMenuEntries;
         private Torvolio.CyCore.Collections.StringObjectDictionary helpMenuEntries;
+        private Torvolio.CyCore.Collections.StringObjectDictionary toolsMenuEntries;
         private System.Windows.Forms.ImageList menuImages;
         private string lastClickedGuid = string.Empty;
         private string previousRibbonTabKey;

@@ -13,8 +13,8 @@ namespace Torvolio.ZenlaFen.Tests
     public class PlugInToolsTests
     {
         /// <summary>Every plug-in initializes in the window but those that refuse this host or an expired licence;
-        /// a click on a roof, terrain, constructional parts or solid construction tool starts that tool, and a
-        /// File > Import entry runs its command.</summary>
+        /// a click on a roof, terrain, constructional parts or solid construction tool starts that tool, and the
+        /// plug-ins' entries of File > Import, Tools > Plug-ins, File, View and Help are placed and run their commands.</summary>
         [Fact]
         public void ThePlugInsToolsAndMenuEntriesStartFromAClick()
         {
@@ -22,9 +22,7 @@ namespace Torvolio.ZenlaFen.Tests
             {
                 string otherHost = new InvalidHostAppException().Message;
                 List<string> unexpected = CyApp.PlugInHost.LoadErrors.Where(error => !error.Contains(otherHost)
-                    && !error.Contains(typeof(LicenseExpiredException).FullName)
-                    // the help plug-in reads the machine through WMI (System.Management), which Mono does not serve
-                    && !error.Contains("(Torvolio.PlugIns.HtmlHelp.HtmlHelp)")).ToList();
+                    && !error.Contains(typeof(LicenseExpiredException).FullName)).ToList();
                 Assert.Empty(unexpected);
 
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
@@ -40,7 +38,33 @@ namespace Torvolio.ZenlaFen.Tests
                 // the import asks for its file: the user cancels
                 Assert.Single(ProgramWindow.Answering("Cancel", () => window.InvokeToolClickEvent(arCon.Key)));
                 CyApp.ActiveDocument.ToolStack.AbortAllTools();
+
+                // Entries of the Tools > Plug-ins, File, View and Help menus: the power plan's export asks for its
+                // report, the thermal bridge module asks for its file, the solar plants' widget shows.
+                PopupMenuTool plugIns = (PopupMenuTool)Menu(toolbars, "ToolsMenu").Tools["PlugIns"];
+                Assert.Contains(ProgramWindow.Answering("Cancel", () => window.InvokeToolClickEvent(Entry(plugIns, "Power Plan").Key)),
+                    box => box.Contains("PowerPlan.lst"));
+                Assert.Contains(ProgramWindow.Answering("Cancel", () => window.InvokeToolClickEvent(Entry(Menu(toolbars, "FileMenu"), "Open thermal bridge module...").Key)),
+                    box => box.StartsWith("Open:"));
+                StateButtonTool solar = (StateButtonTool)Entry(Menu(toolbars, "ViewMenu"), "PV-Anlagen anzeigen");
+                solar.Checked = true;
+                window.InvokeToolClickEvent(solar.Key);
+                Assert.Contains(System.Windows.Forms.Application.OpenForms.Cast<Form>(), form => form.GetType().Name == "SolarWidget" && form.Visible);
+                solar.Checked = false;
+                window.InvokeToolClickEvent(solar.Key);
+                Assert.DoesNotContain(System.Windows.Forms.Application.OpenForms.Cast<Form>(), form => form.GetType().Name == "SolarWidget");
+                Entry(Menu(toolbars, "HelpMenu"), "Training videos");
             });
+        }
+
+        static PopupMenuTool Menu(UltraToolbarsManager toolbars, string key)
+        {
+            return (PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools[key];
+        }
+
+        static ToolBase Entry(PopupMenuTool menu, string caption)
+        {
+            return menu.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == caption);
         }
 
         /// <summary>Shows a plug-in's category and clicks one of its tools (or a tool in one of its popups); returns
