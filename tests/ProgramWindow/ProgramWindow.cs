@@ -148,20 +148,33 @@ namespace Torvolio.Tests
         }
 
         /// <summary>Runs an action while a user answers each modal form that comes up with the button that
-        /// <paramref name="choose"/> picks (null: leaves the form open).</summary>
+        /// <paramref name="choose"/> picks (null: leaves the form open); a form's text is its title, its labels and
+        /// the message of a message box.</summary>
         public static List<string> Answering(Func<Form, Button> choose, Action action)
         {
             List<string> answered = new List<string>();
             System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
+            // The click runs after the tick (the window system fires no tick of a timer inside its own tick), so a
+            // box that the click opens is answered too.
+            int clicking = 0;
             user.Tick += (s, e) =>
             {
+                if (clicking > 0)
+                    return;
                 foreach (Form box in System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.Modal && f.Visible).ToList())
                 {
                     Button button = choose(box);
                     if (button == null)
                         continue;
-                    answered.Add(box.Text + ": " + string.Join(" ", AllControls(box).OfType<Label>().Select(l => l.Text)));
-                    button.PerformClick();
+                    // Mono's message box draws its message itself
+                    object message = box.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)?.GetValue(box);
+                    answered.Add(box.Text + ": " + string.Join(" ", AllControls(box).OfType<Label>().Select(l => l.Text).Concat(new[] { message as string }.Where(m => m != null))));
+                    clicking++;
+                    box.BeginInvoke((MethodInvoker)delegate
+                    {
+                        clicking--;
+                        button.PerformClick();
+                    });
                 }
             };
             user.Start();

@@ -23,8 +23,8 @@ namespace Torvolio.ZenlaFen.Tests
     {
         /// <summary>A new document with lines, a rectangle, walls and the thermal bridge detail of its view is
         /// written as the code's writer writes it behind the demo check (Save itself refuses in the demo), closed,
-        /// and read back by File/Open through the program's open dialog (name typed, OK): the same objects, the
-        /// detail in its 2D view.</summary>
+        /// and read back by File/Open through the program's open dialog (full path typed, OK): the same objects, the
+        /// detail in its 2D view, shown and active.</summary>
         [Fact]
         public void AWrittenDocumentIsReadBackThroughTheOpenDialog()
         {
@@ -44,8 +44,7 @@ namespace Torvolio.ZenlaFen.Tests
                 string[] objects = ObjectTypes(doc);
 
                 IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
-                // The dialog takes a typed name of the working folder as it is (a full path here has the dialog's invalid '/').
-                string file = Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension;
+                string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension);
                 try
                 {
                     Assert.True(writer.Write(doc, file, true));
@@ -55,14 +54,44 @@ namespace Torvolio.ZenlaFen.Tests
                     List<string> boxes = ProgramWindow.Answering(TypeInOpenDialog(file), () => window.InvokeToolClickEvent("Open"));
 
                     Assert.Contains(boxes, b => b.StartsWith("Select file"));
-                    Document back = Assert.Single(CyApp.DocList.Cast<Document>(), d => d.DocumentFileName != null && Path.GetFileName(d.DocumentFileName) == file);
+                    Document back = Assert.Single(CyApp.DocList.Cast<Document>(), d => d.DocumentFileName != null && Path.GetFullPath(d.DocumentFileName) == file);
+                    Assert.Same(back, CyApp.ActiveDocument);
                     Assert.Equal(objects, ObjectTypes(back));
                     View2D view = Assert.IsType<View2D>(Assert.Single(back.Views.Cast<IView>()));
+                    Assert.True(view.Visible);
                     Assert.Contains(view.ViewMap.ViewFoil.BaseObjectList.Cast<object>(), o => o.GetType().FullName == "Brivelin.PlugIns.PsiTherm.Elements.PsiDetailElement");
                 }
                 finally
                 {
                     File.Delete(file);
+                }
+            });
+        }
+
+        /// <summary>File/Open of a name that is no file says so and keeps its dialog open (the user cancels it); a
+        /// text file under the document's extension gives the loader's error. Neither opens a document.</summary>
+        [Fact]
+        public void OpeningAMissingOrATextFileGivesTheCodesMessages()
+        {
+            ProgramWindow.Run(window =>
+            {
+                string extension = ((IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0]).SupportedFileTypes[0].DefaultExtension;
+                string missing = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + extension);
+                string text = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + extension);
+                File.WriteAllText(text, "not a document");
+                int documents = CyApp.DocList.Count;
+                try
+                {
+                    List<string> boxes = ProgramWindow.Answering(TypeInOpenDialog(missing, true), () => window.InvokeToolClickEvent("Open"));
+                    Assert.Contains(boxes, b => b.EndsWith(Torvolio.CyGUI.ResourceHelper.GetString("msgFileDoesntExist")));
+
+                    boxes = ProgramWindow.Answering(TypeInOpenDialog(text), () => window.InvokeToolClickEvent("Open"));
+                    Assert.Contains(boxes, b => b.Contains(Torvolio.CyCore.ResourceHelper.GetString("CyDoc_DocumentOpenErrorMsg")) && b.Contains("No file data"));
+                    Assert.Equal(documents, CyApp.DocList.Count);
+                }
+                finally
+                {
+                    File.Delete(text);
                 }
             });
         }
@@ -112,16 +141,21 @@ namespace Torvolio.ZenlaFen.Tests
                 .FirstOrDefault(b => b.Text.Replace("&", "") == "No" || b.Text.Replace("&", "") == "OK");
         }
 
-        /// <summary>The user of the open dialog: types the name and clicks OK (other boxes: their first button).</summary>
-        static Func<Form, Button> TypeInOpenDialog(string file)
+        /// <summary>The user of the open dialog: types the name and clicks OK, and cancels the dialog when it comes
+        /// back after a message (other boxes: their first button).</summary>
+        static Func<Form, Button> TypeInOpenDialog(string file, bool thenCancel = false)
         {
+            bool told = false;
             return form =>
             {
                 if (form is CyOpenFileDialog)
                 {
+                    if (told && thenCancel)
+                        return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnCancel");
                     ProgramWindow.AllControls(form).Single(c => c.Name == "cboFile").Text = file;
                     return ProgramWindow.AllControls(form).OfType<Button>().Single(b => b.Name == "btnOk");
                 }
+                told = true;
                 return ProgramWindow.AllControls(form).OfType<Button>().First();
             };
         }

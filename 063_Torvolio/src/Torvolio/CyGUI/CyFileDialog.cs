@@ -218,9 +218,9 @@ namespace Torvolio.CyGUI
 			{
 				fqn = fqn.Remove(fqn.Length - Quote.Length, Quote.Length);
 			}
-			// GetInvalidFileNameChars includes '\', so a full path typed into the box would
-			// normally be rejected. CheckInvalidFilePathCharacters lets it through only when the
-			// text starts with a backslash.
+			// GetInvalidFileNameChars includes the directory separator, so a full path typed into the
+			// box would normally be rejected. CheckInvalidFilePathCharacters lets it through only when
+			// the text starts with the separator.
 			if (CheckInvalidFilePathCharacters(fqn) != String.Empty)
 			{
 				MessageBox.Show(ResourceHelper.GetString("msgInvalidFilename"));
@@ -273,14 +273,14 @@ namespace Torvolio.CyGUI
 		private string CheckInvalidFilePathCharacters(string str)
 		{
 			// Returns the first invalid character in the order of GetInvalidFileNameChars, not the
-			// first one that appears in str. A backslash is skipped only when str starts with one.
-			// For example, "\\a\\b" passes, while "a\\b" returns "\\".
+			// first one that appears in str. The directory separator is skipped only when str starts
+			// with one (a rooted path). For example, "\\a\\b" passes, while "a\\b" returns "\\".
 			char[] inv = Path.GetInvalidFileNameChars();
 			for (int c = 0; c < inv.Length; c++)
 			{
 				if (str.Contains(inv[c].ToString()))
 				{
-					if (str.StartsWith(inv[c].ToString()) && inv[c].ToString() == @"\")
+					if (str.StartsWith(inv[c].ToString()) && inv[c] == Path.DirectorySeparatorChar)
 					{
 						continue;
 					}

@@ -81,7 +81,10 @@ namespace Torvolio.CyGUI.Base
 
 		private void OnFormChanged(object sender, EventArgs e)
 		{
-			TakeFromForm();
+			// A form not made yet (its constructor, the kept placement put on it) has no placement of its own that
+			// would be kept over the one it was given.
+			if (form.IsHandleCreated)
+				TakeFromForm();
 		}
 
 		private void OnFormClosed(object sender, FormClosedEventArgs e)
