@@ -145,6 +145,43 @@ namespace Torvolio.CyCatalog.Tests
             });
         }
 
+        /// <summary>A symbol's name changed through the 2D graphics tab's context menu (its dialog, the name typed, OK)
+        /// is written into the symbol's file.</summary>
+        [Fact]
+        public void ASymbolsChangedNameIsWritten()
+        {
+            string symbol = Path.Combine(Root, "Graphics2D", "Basics", "Renamed" + Guid.NewGuid().ToString("N") + ".cys");
+            File.Copy(Path.Combine(Root, "Graphics2D", "Basics", "Square.cys"), symbol);
+            try
+            {
+                ProgramWindow.Run(window =>
+                {
+                    CatalogListView list = ShowCategory(window, "Graphics2D");
+                    list.CurrentPath = Path.GetDirectoryName(symbol);
+                    list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && Path.GetFullPath(item.FileName) == symbol).Selected = true;
+                    ContextMenu menu = ProgramWindow.AllControls(window).OfType<Catalog>().Single().ContextMenu;
+                    typeof(Menu).Assembly.GetType("System.Windows.Forms.ContextMenu").GetMethod("OnPopup", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(menu, new object[] { EventArgs.Empty });
+                    MenuItem rename = menu.MenuItems.Cast<MenuItem>().Single(item => item.Text == "Change symbol name...");
+                    ProgramWindow.Answering(form =>
+                    {
+                        ProgramWindow.AllControls(form).Single(c => c.Name == "txtLogicalName").Text = "Renamed square";
+                        return (Button)form.AcceptButton;
+                    }, rename.PerformClick);
+                });
+                TorvolioFile file = new TorvolioFile();
+                file.Read(symbol);
+                string name = null;
+                foreach (FileChunk chunk in file.Chunks)
+                    if (chunk.ChunkID == TorvolioChunkIDs.CYG_CHUNK_ID_PREVIEW)
+                        TorvolioFile.DecodePreviewChunk(chunk, out name);
+                Assert.Equal("Renamed square", name);
+            }
+            finally
+            {
+                File.Delete(symbol);
+            }
+        }
+
         /// <summary>The catalog root: the test folder (App.config), to which the shipped folders are copied.</summary>
         static string Root
         {

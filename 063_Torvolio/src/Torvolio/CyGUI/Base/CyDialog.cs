@@ -497,6 +497,8 @@ namespace Torvolio.CyGUI.Base
                 // value, so listeners never see a partial copy.
                 dataObject.UpdateDialogData();
             }
+            // as the page dialog does after its modal loop (the base raises it only for a modeless dialog)
+            OnFinishedDialog();
             RemovePreviewObjectsFromDisplay();
             if (data != null)
             {
@@ -564,6 +566,7 @@ namespace Torvolio.CyGUI.Base
                 this.data.UpdateDialogData(dialogObject);
                 dialogObject.FinalizeUpdate(updating);
             }
+            OnFinishedDialog();
             RemovePreviewObjectsFromDisplay();
             if (data != null)
             {
