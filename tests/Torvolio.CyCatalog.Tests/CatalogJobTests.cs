@@ -24,7 +24,8 @@ namespace Torvolio.CyCatalog.Tests
     /// </summary>
     public class CatalogJobTests
     {
-        /// <summary>Each content tab shows its shipped folder, and the folder the item the program wrote.</summary>
+        /// <summary>Each content tab shows its shipped folder, and the folder, opened by a double click, the item the
+        /// program wrote.</summary>
         [Fact]
         public void TheCatalogListsItsShippedFolders()
         {
@@ -35,7 +36,9 @@ namespace Torvolio.CyCatalog.Tests
                     CatalogListView list = ShowCategory(window, shipped[0]);
                     CatalogListViewItem folder = list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && item.IsDir && Path.GetFileName(item.FileName) == "Basics");
                     Assert.Equal(Path.Combine(Root, shipped[0], "Basics"), Path.GetFullPath(folder.FileName));
-                    list.CurrentPath = folder.FileName;
+                    folder.Selected = true;
+                    typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, new object[] { EventArgs.Empty });
+                    Assert.Equal(Path.Combine(Root, shipped[0], "Basics"), Path.GetFullPath(list.CurrentPath));
                     Assert.Contains(shipped[1], Files(list));
                 }
             });
