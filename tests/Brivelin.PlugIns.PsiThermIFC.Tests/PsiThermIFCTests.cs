@@ -34,8 +34,8 @@ namespace Brivelin.PlugIns.PsiThermIFC.Tests
                     // the menu entry's command
                     MethodInfo command = plugIn.GetType().GetMethod("menuClick", BindingFlags.NonPublic | BindingFlags.Instance);
                     var answered = ProgramWindow.Answering("OK", () => command.Invoke(plugIn, new object[] { CyApp.ActiveView, string.Empty }));
-                    // one box, the licence message (no caption; Mono draws its text), and no import dialog
-                    Assert.Equal(": ", Assert.Single(answered));
+                    // one box, the licence message (no caption), and no import dialog
+                    Assert.Equal(": The IFC import of the thermal bridge module is not licensed.", Assert.Single(answered));
                     Assert.Null(plugIn.GetType().GetField("importDlg", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(plugIn));
 
                     // behind the check: the dialog as the command makes it on the remembered file

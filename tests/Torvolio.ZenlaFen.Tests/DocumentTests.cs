@@ -54,7 +54,7 @@ namespace Torvolio.ZenlaFen.Tests
                     List<string> boxes = ProgramWindow.Answering(TypeInOpenDialog(file), () => window.InvokeToolClickEvent("Open"));
 
                     Assert.Contains(boxes, b => b.StartsWith("Select file"));
-                    Document back = Assert.Single(CyApp.DocList.Cast<Document>(), d => d.DocumentFileName != null && Path.GetFullPath(d.DocumentFileName) == file);
+                    Document back = Assert.Single(CyApp.DocList.Cast<Document>(), d => !string.IsNullOrEmpty(d.DocumentFileName) && Path.GetFullPath(d.DocumentFileName) == file);
                     Assert.Same(back, CyApp.ActiveDocument);
                     Assert.Equal(objects, ObjectTypes(back));
                     View2D view = Assert.IsType<View2D>(Assert.Single(back.Views.Cast<IView>()));
