@@ -378,7 +378,12 @@ namespace Torvolio.ZenlaFen
                     // recreated without being shown.
                     if (formProps != null)
                     {
-                        if (formProps.Visible) view.Show();
+                        if (formProps.Visible)
+                        {
+                            view.Show();
+                            // as below: Mono leaves the child that was active before active
+                            view.Activate();
+                        }
                         else view.FormProps.OnInvisibleRecreation();
                     }
                     else

@@ -21,6 +21,10 @@ namespace Torvolio.ZenlaFen.Tests
 {
     public class DocumentTests
     {
+        /// <summary>A folder of the tests' own: the open dialog lists the folder it was last in, and a full temp
+        /// folder makes that slow.</summary>
+        static readonly string Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+
         /// <summary>A new document with lines, a rectangle, walls and the thermal bridge detail of its view is
         /// written as the code's writer writes it behind the demo check (Save itself refuses in the demo), closed,
         /// and read back by File/Open through the program's open dialog (full path typed, OK): the same objects, the
@@ -44,7 +48,7 @@ namespace Torvolio.ZenlaFen.Tests
                 string[] objects = ObjectTypes(doc);
 
                 IDocumentWriter writer = (IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0];
-                string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension);
+                string file = Path.Combine(Folder, Guid.NewGuid().ToString("N") + writer.SupportedFileTypes[0].DefaultExtension);
                 try
                 {
                     Assert.True(writer.Write(doc, file, true));
@@ -76,8 +80,8 @@ namespace Torvolio.ZenlaFen.Tests
             ProgramWindow.Run(window =>
             {
                 string extension = ((IDocumentWriter)IOManager.IORegistry[CyFileType.Document].Writers[0]).SupportedFileTypes[0].DefaultExtension;
-                string missing = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + extension);
-                string text = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + extension);
+                string missing = Path.Combine(Folder, Guid.NewGuid().ToString("N") + extension);
+                string text = Path.Combine(Folder, Guid.NewGuid().ToString("N") + extension);
                 File.WriteAllText(text, "not a document");
                 int documents = CyApp.DocList.Count;
                 try

@@ -194,7 +194,12 @@ namespace Infragistics.Win.UltraWinToolbars
         protected override ToolStripItem CreateItemCore(bool inMenu)
         {
             ToolStripDropDownItem item;
-            if (inMenu) item = new ToolStripMenuItem();
+            if (inMenu)
+            {
+                item = new ToolStripMenuItem();
+                // a menu entry with no entries under it acts on a click as a button does
+                item.Click += (s, e) => { if (Tools.Count == 0) RaiseToolClick(); };
+            }
             else if (DropDownArrowStyle == DropDownArrowStyle.Segmented || DropDownArrowStyle == DropDownArrowStyle.SegmentedStateButton)
             {
                 var split = new ToolStripSplitButton();
