@@ -32,5 +32,7 @@ namespace Torvolio.CyCore
 		RibbonTERRAIN,
 		RibbonVIEW,
 		RibbonVIEW3D,
+		// named by the surface editor
+		Insert,
 	}
 }

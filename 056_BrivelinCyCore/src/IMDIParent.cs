@@ -150,6 +150,9 @@ namespace Torvolio.CyCore
 		/// <summary>Adds the pane to the toolbox.</summary>
 		void AddToolboxItem(ToolboxItemData itemData);
 
+		/// <summary>Hides the toolbox pane of the key; false when no pane has it.</summary>
+		bool HideToolboxItem(string key);
+
 		/// <summary>Brings the toolbox pane holding the control to the front.</summary>
 		void ActivateToolboxItem(Control control);
 

@@ -32,5 +32,7 @@ namespace Torvolio.CyCore
 		// named by the ACP loader
 		Animation = 1 << 18,
 		Geometry = 1 << 19,
+		// named by the surface editor
+		NoRedraw = 1 << 20,
 	}
 }

@@ -44,6 +44,9 @@ namespace Torvolio.CyMath
       Undefined = None,
       CCW = CounterClockwise,
       CW = Clockwise,
+      // named by the surface editor
+      UpDown = 8,
+      DownUp = 9,
     }
 
     /// <summary>

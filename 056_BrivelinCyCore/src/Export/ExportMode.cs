@@ -7,5 +7,7 @@ namespace Torvolio.CyCore.Export
 	{
 		Printer,
 		Designer,
+		// named by the surface editor
+		QuickView,
 	}
 }

@@ -18,5 +18,7 @@ namespace Torvolio.CyCore.PlugIn
 		Scripting,
 		Information,
 		Help,
+		// named by the surface editor
+		Reports,
 	}
 }

@@ -36,5 +36,7 @@ namespace Torvolio.CyCore.PlugIn
 		Help_HelpTopics,
 		// named by the ACP loader
 		PlugInAbout,
+		// named by the surface editor
+		Reports_PlugInReports,
 	}
 }

@@ -49,7 +49,9 @@ namespace Torvolio.CyCore.Tools
 		{
 			Exclusive,
 			Nestable,
-			ActiveToolExclusive
+			ActiveToolExclusive,
+			// named by the surface editor
+			Edit,
 		}
 
 		/// <summary>

@@ -79,6 +79,15 @@ namespace Torvolio.CyMath.Collections
     }
 
     /// <summary>
+    /// Moves every polygon by the x and y of the translation (as Poly3ExList.Translate does in 3D).
+    /// </summary>
+    public void Translate(Vector3 translation)
+    {
+      foreach (Poly2Ex p in this)
+        p.Translate(translation.x, translation.y);
+    }
+
+    /// <summary>
     /// The bounding box of all polygons; empty for an empty list.
     /// </summary>
     public BBox2 GetBBox()

@@ -28,6 +28,8 @@ using Geo2D = Torvolio.CyMath.Geo2D;
 using Geo3D = Torvolio.CyMath.Geo3D;
 using Torvolio.PlugIns.SurfaceEditor;
 using CyCore = Torvolio.CyCore;
+using CyMath = Torvolio.CyMath;
+using ResourceHelper = Torvolio.PlugIns.SurfaceEditor.ResourceHelper;
 using CyPlugIn = Torvolio.CyPlugIn;
 using CyAEC = Torvolio.CaltaRa;
 using SurfaceContour = Torvolio.CaltaRa.Elements.Surfaces.SurfaceContour;
@@ -411,7 +413,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                 ToolInsertGridElement toolInsert = new ToolInsertGridElement(mv.Document, mv.ActiveFoil, Strings.strPlane);
                 mv.Document.ToolStack.Push(toolInsert, true);
 
-                var toolPlane = new CyAEC.Elements.Wall.MultiWallPlaneTool(mv.Document, mv.ActiveFoil, Strings.strPlane);
+                var toolPlane = new Torvolio.CaltaRa.Elements.Wall.MultiWallPlaneTool(mv.Document, mv.ActiveFoil, Strings.strPlane);
                 mv.Document.ToolStack.Push(toolPlane, true);
             }
         }
@@ -831,7 +833,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
             RasterElementReport report = new RasterElementReport(data);
 
             // The report is written only on OK, as a quick view.
-            if (data.ShowDialog(CyCore.Application.MDIParent) == DialogResult.OK)
+            if (data.ShowDialog((IWin32Window)CyCore.Application.MDIParent) == DialogResult.OK)
             {
                 report.Write(ExportMode.QuickView);
             }

@@ -14,5 +14,7 @@ namespace Torvolio.CaltaRa.Model
 		// named by the ACP loader
 		ForFoil,
 		SubTree,
+		// named by the surface editor
+		AllNoGroups,
 	}
 }

@@ -94,6 +94,8 @@ namespace Torvolio.CyGUI.Controls
 		MilliMeter,
 		// named by the ACP loader
 		Measure,
+		// named by the surface editor
+		Integer,
 	}
 
 	internal enum ShellItemType

@@ -70,6 +70,14 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 
 		}
 
+		/// <summary>
+		/// The polygon tool as the plug-in starts it: a closed polygon with the default cursor.
+		/// </summary>
+		public ToolSurfacePolygon(Torvolio.CyCore.Document doc, BFoil foil, string undoText)
+			: this(doc, foil, undoText, null, ExclusiveMode.Edit, PolyType.Polygon)
+		{
+		}
+
 		//Methods
 		public override Tool.Result Finish(bool aborted)
 		{
