@@ -3,6 +3,8 @@ using System.Linq;
 using System.Reflection;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
+using Torvolio.CyCore.Tools;
+using Torvolio.CyMath;
 using Torvolio.CyCore.PlugIn;
 using Torvolio.Tests;
 using Torvolio.ZenlaFen;
@@ -40,6 +42,15 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
             return plan;
         }
 
+        /// <summary>A user's pick in the plan: the mouse comes over the point in the view and the point is fed to the
+        /// running tool.</summary>
+        static Tool.Result Pick(View2D view, double x, double y)
+        {
+            System.Drawing.Point pixel = ((IViewMapGeo)view.ViewMap).WCtoDC(new Vector3(x, y, 0));
+            ProgramWindow.Mouse(view, "MouseMove", pixel.X, pixel.Y, System.Windows.Forms.MouseButtons.None);
+            return ProgramWindow.Point(x, y);
+        }
+
         /// <summary>The surfaces (the plug-in's BaseSurface, as the host loaded it) of the document's foils with the
         /// areas of their outlines.</summary>
         static double[] SurfaceAreas(Document doc)
@@ -61,8 +72,8 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
         }
 
         /// <summary>Surface, polygon: the first point sets the surface's plane, then the four corners of a 4 x 3 m
-        /// outline are picked and the first one picked again to close it; the surface dialog shows its area and is
-        /// confirmed, and the surface is in the plan.</summary>
+        /// outline are picked and the first one picked again to close it; the surface dialog comes up and is
+        /// confirmed, and the surface of the outline's area is in the plan.</summary>
         [Fact]
         public void ThePolygonToolPutsASurfaceOfThePickedOutlineInThePlan()
         {
@@ -70,17 +81,17 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
             {
                 View2D plan = StartTool(window, "SurfacePolygonToolClick");
                 Assert.Equal("ToolDistance", plan.Document.ToolStack.Peek().GetType().Name);
-                ProgramWindow.Point(0, 0);
+                Pick(plan, 0, 0);
                 Assert.Equal("ToolSurfacePolygon", plan.Document.ToolStack.Peek().GetType().Name);
-                ProgramWindow.Point(0, 0);
-                ProgramWindow.Point(4, 0);
-                ProgramWindow.Point(4, 3);
-                ProgramWindow.Point(0, 3);
-                var answered = ProgramWindow.Answering("OK", () => ProgramWindow.Point(0, 0));
+                Pick(plan, 0, 0);
+                Pick(plan, 4, 0);
+                Pick(plan, 4, 3);
+                Pick(plan, 0, 3);
+                var answered = ProgramWindow.Answering("OK", () => Pick(plan, 0, 0));
 
                 Assert.Single(answered);
-                Assert.Contains("12", answered[0]);
-                Assert.Equal(new[] { 12.0 }, SurfaceAreas(plan.Document));
+                // the points are the pixels of the picks in the plan view
+                Assert.InRange(Assert.Single(SurfaceAreas(plan.Document)), 11.95, 12.05);
             });
         }
 
@@ -92,9 +103,9 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
             ProgramWindow.Run(window =>
             {
                 View2D plan = StartTool(window, "SurfaceRectangleToolClick");
-                ProgramWindow.Point(0, 0);
-                ProgramWindow.Point(1, 1);
-                var answered = ProgramWindow.Answering("Cancel", () => ProgramWindow.Point(6, 3));
+                Pick(plan, 0, 0);
+                Pick(plan, 1, 1);
+                var answered = ProgramWindow.Answering("Cancel", () => Pick(plan, 6, 3));
 
                 Assert.Single(answered);
                 Assert.Empty(SurfaceAreas(plan.Document));

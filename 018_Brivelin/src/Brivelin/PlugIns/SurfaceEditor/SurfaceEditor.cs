@@ -563,12 +563,12 @@ namespace Brivelin.PlugIns.SurfaceEditor
             if (borderS.Points.Count > 2)
                 result = Geo2D.Poly2Clipper.Clip(Geo2D.Poly2Clipper.OperationType.Difference, borderS, surfacePoly2);
 
-            if (borderS.Points.Count > 2)
+            if (borderS.Points.Count > 2 && result.Count > 0)
                 result = Geo2D.Poly2Clipper.Clip(Geo2D.Poly2Clipper.OperationType.Intersection, borderS, result[0]);
 
             // Compute the 3D polyline
 
-            if (result == null)
+            if (result == null || result.Count == 0)
                 surfacePoly = new Geo3D.Poly3(new Geo3D.Poly3(surfacePoly2));
             else
                 surfacePoly = new Geo3D.Poly3(new Geo3D.Poly3(result[0]));

@@ -3,6 +3,7 @@ using System.Runtime.Serialization;
 
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Elements.Surfaces;
+using Torvolio.CyGUI.Base;
 
 namespace Torvolio.PlugIns.SurfaceEditor
 {
@@ -10,7 +11,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 	/// The properties of a BaseSurface: size, offset, contours and material of the shared surface settings.
 	/// </summary>
 	[Serializable]
-	public class SurfaceProperties : BaseSurfaceProperties
+	public class SurfaceProperties : BaseSurfaceProperties, ICyDialogPageProvider
 	{
 		/// <summary>
 		/// Initializes a new instance for BaseSurface objects with the program's default material.
@@ -39,6 +40,26 @@ namespace Torvolio.PlugIns.SurfaceEditor
 		public override object Clone()
 		{
 			return new SurfaceProperties(this);
+		}
+
+		/// <summary>
+		/// Adds the surface page (Brivelin.PlugIns.SurfaceEditor.SurfacePropertiesPage), the page that edits
+		/// these properties, under the parent page or at the dialog's top level.
+		/// </summary>
+		public bool AddDialogPages(CyDialogPageArgs args)
+		{
+			if (args == null)
+				return false;
+
+			var page = new Brivelin.PlugIns.SurfaceEditor.SurfacePropertiesPage();
+			page.SetDataReference(this);
+			page.ListImage = ResourceHelper.LoadBitmap("imgSurfaceEditor");
+			page.TreeImage = page.ListImage;
+			if (args.ParentPageNode != null)
+				args.ParentPageNode.PageNodes.Add(page);
+			else
+				args.PageContainer.PageNodes.Add(page);
+			return true;
 		}
 	}
 }
