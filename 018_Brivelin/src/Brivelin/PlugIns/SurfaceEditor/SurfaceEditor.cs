@@ -28,6 +28,8 @@ using Geo2D = Torvolio.CyMath.Geo2D;
 using Geo3D = Torvolio.CyMath.Geo3D;
 using Torvolio.PlugIns.SurfaceEditor;
 using CyCore = Torvolio.CyCore;
+using CyMath = Torvolio.CyMath;
+using ResourceHelper = Torvolio.PlugIns.SurfaceEditor.ResourceHelper;
 using CyPlugIn = Torvolio.CyPlugIn;
 using CyAEC = Torvolio.CaltaRa;
 using SurfaceContour = Torvolio.CaltaRa.Elements.Surfaces.SurfaceContour;
@@ -411,7 +413,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                 ToolInsertGridElement toolInsert = new ToolInsertGridElement(mv.Document, mv.ActiveFoil, Strings.strPlane);
                 mv.Document.ToolStack.Push(toolInsert, true);
 
-                var toolPlane = new CyAEC.Elements.Wall.MultiWallPlaneTool(mv.Document, mv.ActiveFoil, Strings.strPlane);
+                var toolPlane = new Torvolio.CaltaRa.Elements.Wall.MultiWallPlaneTool(mv.Document, mv.ActiveFoil, Strings.strPlane);
                 mv.Document.ToolStack.Push(toolPlane, true);
             }
         }
@@ -561,12 +563,12 @@ namespace Brivelin.PlugIns.SurfaceEditor
             if (borderS.Points.Count > 2)
                 result = Geo2D.Poly2Clipper.Clip(Geo2D.Poly2Clipper.OperationType.Difference, borderS, surfacePoly2);
 
-            if (borderS.Points.Count > 2)
+            if (borderS.Points.Count > 2 && result.Count > 0)
                 result = Geo2D.Poly2Clipper.Clip(Geo2D.Poly2Clipper.OperationType.Intersection, borderS, result[0]);
 
             // Compute the 3D polyline
 
-            if (result == null)
+            if (result == null || result.Count == 0)
                 surfacePoly = new Geo3D.Poly3(new Geo3D.Poly3(surfacePoly2));
             else
                 surfacePoly = new Geo3D.Poly3(new Geo3D.Poly3(result[0]));
@@ -831,7 +833,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
             RasterElementReport report = new RasterElementReport(data);
 
             // The report is written only on OK, as a quick view.
-            if (data.ShowDialog(CyCore.Application.MDIParent) == DialogResult.OK)
+            if (data.ShowDialog((IWin32Window)CyCore.Application.MDIParent) == DialogResult.OK)
             {
                 report.Write(ExportMode.QuickView);
             }
