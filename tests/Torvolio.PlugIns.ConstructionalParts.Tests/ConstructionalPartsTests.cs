@@ -23,14 +23,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
     {
         static View2D NewDocument(MDIParent window)
         {
-            List<View2D> before = window.MdiChildren.OfType<View2D>().ToList();
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            // The user draws building elements in a plan view of the new document (Window/New 2D view): its own
+            // view is a thermal bridge detail.
+            window.InvokeToolClickEvent("New2DView");
             System.Windows.Forms.Application.DoEvents();
-            // The user works in the new document's view.
-            View2D view = window.MdiChildren.OfType<View2D>().Single(v => !before.Contains(v));
-            if (window.ActiveMdiChild != view)
-                view.Activate();
-            System.Windows.Forms.Application.DoEvents();
+            View2D view = (View2D)window.ActiveMdiChild;
             Assert.Same(view.Document, CyApp.ActiveDocument);
             return view;
         }
@@ -95,8 +93,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 }, () => Click(view, new Point(300, 200)));
                 Assert.Single(asked);
                 BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
-                // the typed length is that of a wall side the input goes by; the centre line is longer by the ends
-                Assert.InRange(wall.Length, 5.0, 5.0 + 3 * wall.Thickness);
+                // the typed length is measured from the start point (the second click gave only the direction)
+                Assert.Equal(5.0, wall.Length, 6);
                 Vector3 start = map.DCtoWC(new Point(100, 200));
                 Assert.True(Math.Min(wall.CenterLine.p1.GetDistanceTo(start), wall.CenterLine.p2.GetDistanceTo(start)) < 0.5);
                 Assert.IsType<Wall.WallTool>(CyApp.ActiveDocument.ToolStack.Peek());

@@ -36,6 +36,8 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
         static BaseRoofShape DrawRoof(Torvolio.ZenlaFen.MDIParent window, out int pages)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
+            window.InvokeToolClickEvent("New2DView");
             Document doc = CyApp.ActiveDocument;
             // The window gives the plug-in's roof tools (their kind) no button yet: the rectangle tool is started by
             // the handler of its button, on the plug-in object the host created.

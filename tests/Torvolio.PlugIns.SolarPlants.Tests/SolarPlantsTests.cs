@@ -40,6 +40,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             ProgramWindow.Run(window =>
             {
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
+                window.InvokeToolClickEvent("New2DView");
                 Document doc = CyApp.ActiveDocument;
                 // The window gives the roof plug-in's tools (their kind) no button yet, and passes no tool id to the
                 // solar tool's handler: both are started by the handlers of their buttons, on the plug-in objects.

@@ -20,11 +20,13 @@ namespace Torvolio.PlugIns.StairConstruction.Tests
     /// and the stair dialog answered with OK.</summary>
     public class StairConstructionTests
     {
-        /// <summary>File/New (its kind of project answered with OK); the user clicks into the new document's 2D
-        /// view, which makes it the active view.</summary>
+        /// <summary>File/New (its kind of project answered with OK), then a plan view of it (Window/New 2D view: the
+        /// new document's own view is a thermal bridge detail); the user clicks into it, which makes it the active
+        /// view.</summary>
         static Document NewDocument(MDIParent window)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
             Document doc = (Document)CyApp.DocList[CyApp.DocList.Count - 1];
             CyApp.ActivateView(window.MdiChildren.OfType<IView>().Last(v => v.Document == doc));
             System.Windows.Forms.Application.DoEvents();

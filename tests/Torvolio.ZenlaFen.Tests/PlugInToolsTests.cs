@@ -28,6 +28,8 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Empty(unexpected);
 
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
+                window.InvokeToolClickEvent("New2DView");
                 UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 Assert.Equal("RoofToolRect", Start(window, toolbars, "Roof", "Insert roof shape"));
                 Assert.Equal("TerrainFormHillToolRect", Start(window, toolbars, "Terrain", "Hill"));

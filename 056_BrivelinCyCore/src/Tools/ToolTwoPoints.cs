@@ -73,11 +73,12 @@ namespace Torvolio.CyCore.Tools
 		}
 
 		/// <summary>
-		/// The last point given; null before the first.
+		/// The point the segment being drawn starts at (a point that only gives a direction is not one); null
+		/// before the first.
 		/// </summary>
 		public Vector3 PreviousPoint
 		{
-			get { return this.count > 0 && this.points.Count > 0 ? this.points[this.points.Count - 1] : null; }
+			get { return this.count > 0 ? this.startPoint : null; }
 		}
 
 		/// <summary>

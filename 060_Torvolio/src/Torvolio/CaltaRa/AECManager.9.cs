@@ -647,8 +647,10 @@ namespace Torvolio.CaltaRa
                 {
                     BEnvironment environment = AECManager.GetEnvironment(e.View.Document);
                     // Assumes the document has an environment with a current building, story and
-                    // foil; if any of these is null, the line throws.
-                    e.View.ViewMap.ActiveFoil = environment.CurrentBuilding.CurrentStory.CurrentFoil;
+                    // foil; if any of these is null, the line throws. A view made to draw into its
+                    // own foil (graphics and thermal bridge detail views) keeps it.
+                    if (e.View.ViewMap.ActiveFoil != e.View.ViewMap.ViewFoil)
+                        e.View.ViewMap.ActiveFoil = environment.CurrentBuilding.CurrentStory.CurrentFoil;
 
                     if (e.View.ViewMap.ViewFoil != null)
                     {

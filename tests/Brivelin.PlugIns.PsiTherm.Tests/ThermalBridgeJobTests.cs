@@ -1,0 +1,113 @@
+using System;
+using System.Linq;
+using Brivelin.PlugIns.PsiTherm.Elements;
+using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
+using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
+using Brivelin.PlugIns.PsiTherm.Elements.Tools;
+using Torvolio.CaltaRa;
+using Torvolio.CaltaRa.Materials;
+using Torvolio.CyCore.Tools;
+using Torvolio.Tests;
+using Torvolio.ZenlaFen;
+using Xunit;
+using CyApp = Torvolio.CyCore.Application;
+
+namespace Brivelin.PlugIns.PsiTherm.Tests
+{
+	/// <summary>
+	/// The thermal bridge jobs as a user does them in the program's window (File/New gives a thermal bridge
+	/// detail): drawing material areas, setting boundaries, calculating, printing the protocol.
+	/// </summary>
+	public class ThermalBridgeJobTests
+	{
+		const string Category = "83bb95a6-c60a-11d3-b8e3-0004aca99325";
+		const string RectangularArea = "c4b0aace-bf97-11d4-98c0-00104b7a562d";
+		const string PolygonalArea = "420c9620-c875-11d5-98ca-00104b7a562d";
+		const string InsideBoundaryLine = "eacbf90c-7165-42d9-a6b0-25ba0ce875d8";
+		const string OutsideBoundaryLine = "fe580961-fa92-4bf2-a95b-3b046e2741ef";
+		const string MeshAndCalculate = "a2d9c9ef-38a4-4af2-8be1-8de6abac9724";
+
+		/// <summary>A new thermal bridge detail (File/New), its category's tools shown.</summary>
+		internal static PsiDetailElement NewDetail(MDIParent window)
+		{
+			ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+			System.Windows.Forms.Application.DoEvents();
+			window.InvokeToolClickEvent(Category);
+			return PsiDetailElement.Find(CyApp.ActiveView.ActiveFoil);
+		}
+
+		/// <summary>A user OKs the boxes of a calculation and leaves its protocol window, which runs it and
+		/// closes itself.</summary>
+		internal static System.Windows.Forms.Button OkButCalculation(System.Windows.Forms.Form form)
+		{
+			if (form is Brivelin.PlugIns.PsiTherm.Forms.PsiThermCalcProtocol)
+				return null;
+			return ProgramWindow.AllControls(form).OfType<System.Windows.Forms.Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+		}
+
+		static void SetBoundaryDefaults(int kind, double temperature, double rs)
+		{
+			BoundaryPropertries props = (BoundaryPropertries)CyApp.BaseProps.FindBaseProperties(typeof(BoundaryElement), kind, typeof(BoundaryPropertries));
+			props.Data.psiTemp = temperature;
+			props.Data.psiRs = rs;
+			props.Data.fTemp = temperature;
+			props.Data.fRs = kind == 0 ? 0.25 : rs;
+		}
+
+		/// <summary>The running tool's material: a material of the database.</summary>
+		static void UseMaterial(string name)
+		{
+			Tool tool = CyApp.ActiveDocument.ToolStack.Peek();
+			SuperElementBaseProperties props = tool.Properties.Cast<object>().OfType<SuperElementBaseProperties>().Single();
+			AECMaterial material = AECManager.MaterialDatabase.FindMaterial(name);
+			Assert.NotNull(material);
+			((AECMaterial)props.Material).CopyValuesFrom(material);
+		}
+
+		/// <summary>A wall of 0.2 m reinforced concrete (rectangle tool) and 0.16 m insulation (polygon tool), 1 m
+		/// high, inside at x = 0 and outside at x = 0.36: its L2D is the one-dimensional value 1 / (Rsi + d/λ... + Rse).</summary>
+		[Fact]
+		public void DrawnAreasWithBoundariesGiveTheWallsCoupling()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement detail = NewDetail(window);
+				Assert.NotNull(detail);
+
+				window.InvokeToolClickEvent(RectangularArea);
+				Assert.IsType<ToolSuperElementRect>(CyApp.ActiveDocument.ToolStack.Peek());
+				UseMaterial("Beiblatt 2 - Stahlbeton");
+				ProgramWindow.Point(0.0, 0.0);
+				ProgramWindow.Point(0.2, 1.0);
+
+				window.InvokeToolClickEvent(PolygonalArea);
+				Assert.IsType<ToolSuperElementPoly>(CyApp.ActiveDocument.ToolStack.Peek());
+				UseMaterial("Beiblatt 2 - Dämmung");
+				foreach (double[] p in new[] { new[] { 0.2, 0.0 }, new[] { 0.36, 0.0 }, new[] { 0.36, 1.0 }, new[] { 0.2, 1.0 }, new[] { 0.2, 0.0 } })
+					ProgramWindow.Point(p[0], p[1]);
+
+				// The boundaries' defaults as a user sets them (DIN 4108 supplement 2: inside 20 °C, Rsi 0.13; outside -5 °C, Rse 0.04).
+				SetBoundaryDefaults(0, 20.0, 0.13);
+				SetBoundaryDefaults(1, -5.0, 0.04);
+				window.InvokeToolClickEvent(InsideBoundaryLine);
+				ProgramWindow.Point(0.0, 0.0);
+				ProgramWindow.Point(0.0, 1.0);
+				window.InvokeToolClickEvent(OutsideBoundaryLine);
+				ProgramWindow.Point(0.36, 0.0);
+				ProgramWindow.Point(0.36, 1.0);
+
+				var objects = detail.Foil.BaseObjectList.Cast<object>().ToList();
+				SuperElementRect concrete = objects.OfType<SuperElementRect>().Single();
+				SuperElementPoly insulation = objects.OfType<SuperElementPoly>().Single();
+				Assert.Equal(2.3, concrete.SuperProps.Lambda);
+				Assert.Equal(0.04, insulation.SuperProps.Lambda);
+				Assert.Equal(2, objects.OfType<BoundaryElement>().Count());
+
+				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
+				Assert.True(detail.IsCalculated());
+				double l2d = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
+				Assert.Equal(l2d, detail.ResultsPsiCalc.Value_L2D, 2);
+			});
+		}
+	}
+}
