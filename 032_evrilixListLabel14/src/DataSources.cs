@@ -538,7 +538,7 @@ namespace evrilix.ListLabel14
                         else
                         {
                             // add the value to the table
-                            object value = (ie != null ? pi.GetValue(currentObject, null) : null);
+                            object value = (currentObject != null ? pi.GetValue(currentObject, null) : null);
                             row[pi.Name] = (value != null ? value : DBNull.Value);
                         }
                     }
@@ -556,7 +556,7 @@ namespace evrilix.ListLabel14
                         else
                         {
                             // add the value to the table
-                            object value = (ie != null ? fi.GetValue(currentObject) : null);
+                            object value = (currentObject != null ? fi.GetValue(currentObject) : null);
                             row[fi.Name] = (value != null ? value : DBNull.Value);
                         }
                     }
@@ -585,7 +585,7 @@ namespace evrilix.ListLabel14
                             visitedTypeStack.Add(passedType);
                             // The child table is named parent_member, e.g. Customers_Orders, and
                             // its rows link to this row through currentIndex.
-                            AddDataTableFromObject(dataSet, (ie != null ? pi.GetValue(currentObject, null) : null), passedType, tableName + "_" + pi.Name, currentIndex, visitedTypeStack);
+                            AddDataTableFromObject(dataSet, (currentObject != null ? pi.GetValue(currentObject, null) : null), passedType, tableName + "_" + pi.Name, currentIndex, visitedTypeStack);
                             visitedTypeStack.Remove(passedType);
                             // The relation is added once, on the first parent row, named
                             // parent2member, e.g. Customers2Orders. When the table already had
@@ -612,7 +612,7 @@ namespace evrilix.ListLabel14
                         {
                             //put the type until it is finished recursing
                             visitedTypeStack.Add(passedType);
-                            AddDataTableFromObject(dataSet, (ie != null ? fi.GetValue(currentObject) : null), passedType, tableName + "_" + fi.Name, currentIndex, visitedTypeStack);
+                            AddDataTableFromObject(dataSet, (currentObject != null ? fi.GetValue(currentObject) : null), passedType, tableName + "_" + fi.Name, currentIndex, visitedTypeStack);
                             visitedTypeStack.Remove(passedType);
                             if (currentIndex == 1)
                             {

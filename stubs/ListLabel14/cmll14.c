@@ -767,8 +767,10 @@ int LlPrintGetItemsPerTable(int j) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
 int LlPrintGetRemainingItemsPerTableA(int j, const char *f) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
 int LlPrintGetRemainingSpacePerTableA(int j, const char *f, int d) { return getjob(j) ? 0 : ERR_BAD_HANDLE; }
 int LlPrintGetPrinterInfoA(int j, char *prn, int nprn, char *port, int nport) { return printerinfo(j, prn, nprn, port, nport); }
-int LlPrintOptionsDialogA(int j, void *w, const char *t) { return noprinter(j); }
-int LlPrintOptionsDialogTitleA(int j, void *w, const char *title, const char *t) { return noprinter(j); }
+/* The options dialog of a running export (its "printer" is the export) is taken as confirmed. */
+static int printoptions(int h) { return getjob(h) && prints[h - 1].printing ? 0 : noprinter(h); }
+int LlPrintOptionsDialogA(int j, void *w, const char *t) { return printoptions(j); }
+int LlPrintOptionsDialogTitleA(int j, void *w, const char *title, const char *t) { return printoptions(j); }
 int LlPrintSelectOffsetEx(int j, void *w) { return noprinter(j); }
 int LlPrintSetBoxTextA(int j, const char *t, int p) { return accept(j); }
 int LlPrintUpdateBox(int j) { return accept(j); }

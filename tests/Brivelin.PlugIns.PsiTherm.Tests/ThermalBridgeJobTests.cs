@@ -1,5 +1,12 @@
 using System;
+using System.Globalization;
+using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Text;
+using System.Windows.Forms;
+using Brivelin.PlugIns.PsiTherm.Forms;
+using Infragistics.Win.UltraWinToolbars;
 using Brivelin.PlugIns.PsiTherm.Elements;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
 using Brivelin.PlugIns.PsiTherm.Elements.SuperElements;
@@ -38,11 +45,11 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 
 		/// <summary>A user OKs the boxes of a calculation and leaves its protocol window, which runs it and
 		/// closes itself.</summary>
-		internal static System.Windows.Forms.Button OkButCalculation(System.Windows.Forms.Form form)
+		internal static Button OkButCalculation(Form form)
 		{
-			if (form is Brivelin.PlugIns.PsiTherm.Forms.PsiThermCalcProtocol)
+			if (form is PsiThermCalcProtocol)
 				return null;
-			return ProgramWindow.AllControls(form).OfType<System.Windows.Forms.Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+			return ProgramWindow.AllControls(form).OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
 		}
 
 		static void SetBoundaryDefaults(int kind, double temperature, double rs)
@@ -65,36 +72,46 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		}
 
 		/// <summary>A wall of 0.2 m reinforced concrete (rectangle tool) and 0.16 m insulation (polygon tool), 1 m
-		/// high, inside at x = 0 and outside at x = 0.36: its L2D is the one-dimensional value 1 / (Rsi + d/λ... + Rse).</summary>
+		/// high, inside at x = 0 and outside at x = 0.36, drawn in a new detail and calculated.</summary>
+		static PsiDetailElement CalculatedWall(MDIParent window)
+		{
+			PsiDetailElement detail = NewDetail(window);
+			Assert.NotNull(detail);
+
+			window.InvokeToolClickEvent(RectangularArea);
+			Assert.IsType<ToolSuperElementRect>(CyApp.ActiveDocument.ToolStack.Peek());
+			UseMaterial("Beiblatt 2 - Stahlbeton");
+			ProgramWindow.Point(0.0, 0.0);
+			ProgramWindow.Point(0.2, 1.0);
+
+			window.InvokeToolClickEvent(PolygonalArea);
+			Assert.IsType<ToolSuperElementPoly>(CyApp.ActiveDocument.ToolStack.Peek());
+			UseMaterial("Beiblatt 2 - Dämmung");
+			foreach (double[] p in new[] { new[] { 0.2, 0.0 }, new[] { 0.36, 0.0 }, new[] { 0.36, 1.0 }, new[] { 0.2, 1.0 }, new[] { 0.2, 0.0 } })
+				ProgramWindow.Point(p[0], p[1]);
+
+			// The boundaries' defaults as a user sets them (DIN 4108 supplement 2: inside 20 °C, Rsi 0.13; outside -5 °C, Rse 0.04).
+			SetBoundaryDefaults(0, 20.0, 0.13);
+			SetBoundaryDefaults(1, -5.0, 0.04);
+			window.InvokeToolClickEvent(InsideBoundaryLine);
+			ProgramWindow.Point(0.0, 0.0);
+			ProgramWindow.Point(0.0, 1.0);
+			window.InvokeToolClickEvent(OutsideBoundaryLine);
+			ProgramWindow.Point(0.36, 0.0);
+			ProgramWindow.Point(0.36, 1.0);
+
+			ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
+			return detail;
+		}
+
+		/// <summary>The drawn wall's areas carry their materials, and its L2D is the one-dimensional value
+		/// 1 / (Rsi + d/λ... + Rse).</summary>
 		[Fact]
 		public void DrawnAreasWithBoundariesGiveTheWallsCoupling()
 		{
 			ProgramWindow.Run(window =>
 			{
-				PsiDetailElement detail = NewDetail(window);
-				Assert.NotNull(detail);
-
-				window.InvokeToolClickEvent(RectangularArea);
-				Assert.IsType<ToolSuperElementRect>(CyApp.ActiveDocument.ToolStack.Peek());
-				UseMaterial("Beiblatt 2 - Stahlbeton");
-				ProgramWindow.Point(0.0, 0.0);
-				ProgramWindow.Point(0.2, 1.0);
-
-				window.InvokeToolClickEvent(PolygonalArea);
-				Assert.IsType<ToolSuperElementPoly>(CyApp.ActiveDocument.ToolStack.Peek());
-				UseMaterial("Beiblatt 2 - Dämmung");
-				foreach (double[] p in new[] { new[] { 0.2, 0.0 }, new[] { 0.36, 0.0 }, new[] { 0.36, 1.0 }, new[] { 0.2, 1.0 }, new[] { 0.2, 0.0 } })
-					ProgramWindow.Point(p[0], p[1]);
-
-				// The boundaries' defaults as a user sets them (DIN 4108 supplement 2: inside 20 °C, Rsi 0.13; outside -5 °C, Rse 0.04).
-				SetBoundaryDefaults(0, 20.0, 0.13);
-				SetBoundaryDefaults(1, -5.0, 0.04);
-				window.InvokeToolClickEvent(InsideBoundaryLine);
-				ProgramWindow.Point(0.0, 0.0);
-				ProgramWindow.Point(0.0, 1.0);
-				window.InvokeToolClickEvent(OutsideBoundaryLine);
-				ProgramWindow.Point(0.36, 0.0);
-				ProgramWindow.Point(0.36, 1.0);
+				PsiDetailElement detail = CalculatedWall(window);
 
 				var objects = detail.Foil.BaseObjectList.Cast<object>().ToList();
 				SuperElementRect concrete = objects.OfType<SuperElementRect>().Single();
@@ -102,12 +119,55 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				Assert.Equal(2.3, concrete.SuperProps.Lambda);
 				Assert.Equal(0.04, insulation.SuperProps.Lambda);
 				Assert.Equal(2, objects.OfType<BoundaryElement>().Count());
-
-				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
 				Assert.True(detail.IsCalculated());
 				double l2d = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
 				Assert.Equal(l2d, detail.ResultsPsiCalc.Value_L2D, 2);
 			});
+		}
+
+		/// <summary>Settings > thermal bridge settings shows the plug-in's panel; its short PDF report of the calculated
+		/// wall, saved under a name the user types, is written through the report engine with the wall's L2D.</summary>
+		[Fact]
+		public void ShortReportOfTheCalculatedWallIsWrittenWithItsCoupling()
+		{
+			string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+			Directory.CreateDirectory(folder);
+			string pdf = Path.Combine(folder, "wall.pdf");
+			double l2d = 0;
+			try
+			{
+				ProgramWindow.Run(window =>
+				{
+					l2d = CalculatedWall(window).ResultsPsiCalc.Value_L2D;
+					UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+					PopupMenuTool settings = (PopupMenuTool)toolbars.Toolbars["MainMenubar"].Tools["Settings"];
+					window.InvokeToolClickEvent(settings.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Thermal bridge settings...").Key);
+					PsiThermMainCrtl panel = ProgramWindow.AllControls(window).OfType<PsiThermMainCrtl>().Single();
+					Button shortReport = (Button)typeof(PsiThermMainCrtl).GetField("ultraButton4", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(panel);
+					// the user opens the panel's print group by a click on its header
+					Control group = shortReport.Parent;
+					while (!(group is Infragistics.Win.Misc.UltraExpandableGroupBox))
+						group = group.Parent;
+					ProgramWindow.Mouse(group, "MouseClick", 10, 5);
+					// the user OKs the planner's address and types the file name into the save dialog
+					ProgramWindow.Answering(form =>
+					{
+						Button save = ProgramWindow.AllControls(form).OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "Save");
+						ComboBox name = ProgramWindow.AllControls(form).OfType<ComboBox>().FirstOrDefault(c => c.DropDownStyle == ComboBoxStyle.DropDown);
+						if (save == null || name == null)
+							return OkButCalculation(form);
+						name.Text = pdf;
+						return save;
+					}, shortReport.PerformClick);
+				});
+
+				string report = File.ReadAllText(pdf, Encoding.GetEncoding("ISO-8859-1"));
+				Assert.Contains(l2d.ToString("0.0000", CultureInfo.InvariantCulture), report);
+			}
+			finally
+			{
+				Directory.Delete(folder, true);
+			}
 		}
 	}
 }

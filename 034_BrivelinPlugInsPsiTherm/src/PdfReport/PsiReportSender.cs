@@ -104,7 +104,7 @@ namespace Brivelin.PlugIns.PsiTherm.PdfReport
 
 			List<PsiThermItem> items = JM.L(detail);
 			AddAddressVariables(report, detail);
-			report.SetDataBinding(items, string.Empty);
+			report.SetDataBinding(items, typeof(PsiThermItem).Name);
 			report.AutoMasterMode = LlAutoMasterMode.AsVariables;
 			report.AutoDestination = mode;
 			if (pdfFile != null)
