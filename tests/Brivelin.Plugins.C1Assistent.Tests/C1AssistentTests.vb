@@ -125,4 +125,57 @@ Public Class C1AssistentTests
                 Next
             End Sub)
     End Sub
+    ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one shows
+    ''' its details, OK opens its detail in the builder of its area; Cancel closes the form without opening one.</summary>
+    <Fact>
+    Public Sub Supplement2FormListsEntriesAndOpensTheChosenDetail()
+        ProgramWindow.Run(
+            Sub(window)
+                Dim toolbars = Start(window)
+                Dim trees = {"BauteilTreeInnenwand", "BauteilTreeMonolitisch", "BauteilTreeAussengedaemmt", "BauteilTreeZweischalig", "BauteilTreeHolzbauweise"}
+                Dim counts As New List(Of Integer)
+                Dim chosen As String = Nothing
+                Dim shown As String = Nothing
+                Dim opened As String = Nothing
+                ProgramWindow.Answering(
+                    Function(f As Form) As Button
+                        If f.Name = "Form_Beiblatt2" AndAlso counts.Count = 0 Then
+                            For Each name In trees
+                                counts.Add(CType(Find(f, name), AdvTree).Nodes.Count)
+                            Next
+                            If counts(1) = 0 Then f.Close() : Return Nothing
+                            ' the entry of the construction tab shown (the others' trees get no window under Mono until shown)
+                            Dim tabs = CType(Find(f, "TabControlBauweise"), DevComponents.DotNetBar.SuperTabControl)
+                            Dim tree = ProgramWindow.AllControls(tabs.SelectedTab.AttachedControl).OfType(Of AdvTree)().Single()
+                            chosen = tree.Nodes(0).Text
+                            tree.SelectedNode = tree.Nodes(0)
+                            shown = Find(f, "Textfeld_Bezeichnung").Text
+                            f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_OK"), Button).PerformClick))
+                        ElseIf f.Name = "Form_Waermebruecke_bauen" AndAlso opened Is Nothing Then
+                            opened = f.Text
+                            f.BeginInvoke(New Action(AddressOf CType(Find(f, "Button_Abbrechen"), Button).PerformClick))
+                        ElseIf f.GetType().Name = "MessageBoxForm" Then
+                            Return Ok(f)
+                        End If
+                        Return Nothing
+                    End Function,
+                    Sub() window.InvokeToolClickEvent(Tool(toolbars, "DIN 4108 - Beiblatt 2")))
+                Assert.All(counts, Sub(c) Assert.True(c > 0))
+                Assert.Equal(5, counts.Count)
+                Assert.Equal(chosen, shown)
+                Assert.Equal(shown, opened)
+
+                ' Cancel: the form closes and no builder opens.
+                Dim builders = 0
+                ProgramWindow.Answering(
+                    Function(f As Form) As Button
+                        If f.Name = "Form_Beiblatt2" Then Return CType(Find(f, "Button_Abbrechen"), Button)
+                        If f.Name = "Form_Waermebruecke_bauen" Then builders += 1 : f.Close()
+                        Return Nothing
+                    End Function,
+                    Sub() window.InvokeToolClickEvent(Tool(toolbars, "DIN 4108 - Beiblatt 2")))
+                Assert.Equal(0, builders)
+                Assert.DoesNotContain(System.Windows.Forms.Application.OpenForms.Cast(Of Form)(), Function(f) f.Name = "Form_Beiblatt2")
+            End Sub)
+    End Sub
 End Class
