@@ -125,8 +125,9 @@ Public Class C1AssistentTests
                 Next
             End Sub)
     End Sub
-    ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one shows
-    ''' its details, OK opens its detail in the builder of its area; Cancel closes the form without opening one.</summary>
+    ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one (in the
+    ''' construction tab shown) shows its details, OK opens its detail in the builder of its area; Cancel closes the form
+    ''' without opening one.</summary>
     <Fact>
     Public Sub Supplement2FormListsEntriesAndOpensTheChosenDetail()
         ProgramWindow.Run(
