@@ -1,4 +1,5 @@
 using Brivelin.PlugIns.PsiTherm.Forms;
+using Torvolio.Tests;
 using Xunit;
 
 namespace Brivelin.PlugIns.PsiTherm.Tests
@@ -8,20 +9,24 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 	/// </summary>
 	public class PsiThermCalcProtocolTests
 	{
-		/// <summary>Write appends to the last line; before the first line the text is dropped.</summary>
+		/// <summary>Write appends to the last line; before the first line the text is dropped. (The window is made on
+		/// the program window's thread: a form made on another thread stalls that window's later forms under Mono.)</summary>
 		[Fact]
 		public void WriteAppendsToTheLastLine()
 		{
-			using (PsiThermCalcProtocol protocol = new PsiThermCalcProtocol())
+			ProgramWindow.Run(window =>
 			{
-				protocol.Write("lost", false);
-				protocol.Writeln("Nodes: ", false);
-				protocol.Write("42", false);
-				protocol.Writeln("done", false);
+				using (PsiThermCalcProtocol protocol = new PsiThermCalcProtocol())
+				{
+					protocol.Write("lost", false);
+					protocol.Writeln("Nodes: ", false);
+					protocol.Write("42", false);
+					protocol.Writeln("done", false);
 
-				Assert.Equal(new[] { "Nodes: 42", "done" }, protocol.Lines.ToArray());
-				Assert.Equal(protocol.Lines, protocol.GetProtoLines());
-			}
+					Assert.Equal(new[] { "Nodes: 42", "done" }, protocol.Lines.ToArray());
+					Assert.Equal(protocol.Lines, protocol.GetProtoLines());
+				}
+			});
 		}
 	}
 }
