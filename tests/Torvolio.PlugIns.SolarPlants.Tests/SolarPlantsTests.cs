@@ -49,6 +49,8 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             ProgramWindow.Run(window =>
             {
                 ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
+                window.InvokeToolClickEvent("New2DView");
                 Document doc = CyApp.ActiveDocument;
                 window.InvokeToolClickEvent(RoofCategory);
                 window.InvokeToolClickEvent(InsertRoof);
