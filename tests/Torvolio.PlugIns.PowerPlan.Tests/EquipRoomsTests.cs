@@ -76,6 +76,9 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
         static BStory DrawTwoRooms(MDIParent window)
         {
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            // building elements are drawn in a plan view (Window > New 2D view)
+            window.InvokeToolClickEvent("New2DView");
+            System.Windows.Forms.Application.DoEvents();
             ClickWallTool(window, "WallOuter", "WallHow1");
             foreach (Vector2 p in new[] { new Vector2(0, 0), new Vector2(8, 0), new Vector2(8, 5), new Vector2(0, 5), new Vector2(0, 0) })
                 ProgramWindow.Point(p.x, p.y);
@@ -87,8 +90,8 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
             return AECManager.GetEnvironment(CyApp.ActiveDocument).Buildings.Cast<BBuilding>().Single().Stories.Cast<BStory>().First();
         }
 
-        /// <summary>The walls close two rooms. "Equip rooms" clicked in the view File/New opens (not a plan view)
-        /// says that rooms are equipped in a 2D top view; in a new 2D view (Window) the wizard lists both rooms,
+        /// <summary>"Equip rooms" clicked in the view File/New opens (not a plan view) says that rooms are equipped in
+        /// a 2D top view. The walls drawn in a new 2D view (Window) close two rooms; there the wizard lists both rooms,
         /// the user checks them and finishes, and each room gets the default equipment of a room type the
         /// equipment file does not name (of the shipped power items: a socket, a switch and a ceiling lamp), placed
         /// inside it on the story's power symbol foil.</summary>
@@ -97,17 +100,15 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
         {
             ProgramWindow.Run(window =>
             {
-                BStory story = DrawTwoRooms(window);
-                List<BRoom> rooms = story.Rooms.Cast<BRoom>().ToList();
-                Assert.Equal(2, rooms.Count);
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
                 ToolBase equip = EquipTool(window);
-
                 List<string> said = new List<string>();
                 ProgramWindow.Answering(box => { said.Add(BoxText(box)); return ProgramWindow.Confirm(box); }, () => window.InvokeToolClickEvent(equip.Key));
                 Assert.Equal(new[] { "The rooms can only be equipped in a 2D top view." }, said);
 
-                window.InvokeToolClickEvent("New2DView");
-                System.Windows.Forms.Application.DoEvents();
+                BStory story = DrawTwoRooms(window);
+                List<BRoom> rooms = story.Rooms.Cast<BRoom>().ToList();
+                Assert.Equal(2, rooms.Count);
                 List<string> listed = EquipAllRooms(window, equip);
                 Assert.Equal(rooms.Select(r => r.Props.ObjectName).OrderBy(n => n), listed.OrderBy(n => n));
 
@@ -131,7 +132,6 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
             ProgramWindow.Run(window =>
             {
                 BStory story = DrawTwoRooms(window);
-                window.InvokeToolClickEvent("New2DView");
                 System.Windows.Forms.Application.DoEvents();
                 ViewMan plan = CyApp.ActiveView.ViewMap.ViewMan;
                 plan.ViewVisibilities.SetBaseObjectTypeInvisible(typeof(Torvolio.CaltaRa.Elements.BaseFloor));
@@ -151,7 +151,6 @@ namespace Torvolio.PlugIns.PowerPlan.Tests
             ProgramWindow.Run(window =>
             {
                 BStory story = DrawTwoRooms(window);
-                window.InvokeToolClickEvent("New2DView");
                 System.Windows.Forms.Application.DoEvents();
                 EquipAllRooms(window, EquipTool(window));
                 ProgramWindow.Answering(form => ((CyWizard)form).btnNext, () => window.InvokeToolClickEvent(EquipTool(window).Key));

@@ -28,11 +28,13 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
             get { return CyPlugInHost.PlugIns.Cast<PlugInData>().Single(d => d.PlugIn.GetType().FullName == "Brivelin.PlugIns.SurfaceEditor.SurfaceEditor"); }
         }
 
-        /// <summary>File/New, and one of the plug-in's surface tools started in the new plan view by its handler.</summary>
+        /// <summary>File/New and Window > New 2D view, and one of the plug-in's surface tools started in that plan
+        /// view by its handler.</summary>
         static View2D StartTool(MDIParent window, string handler)
         {
-            var before = window.MdiChildren.ToList();
             ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            var before = window.MdiChildren.ToList();
+            window.InvokeToolClickEvent("New2DView");
             System.Windows.Forms.Application.DoEvents();
             View2D plan = window.MdiChildren.Except(before).OfType<View2D>().Single();
             Type plugIn = PlugIn.PlugIn.GetType();

@@ -43,6 +43,8 @@ namespace Torvolio.ZenlaFen.Tests
 
                 // Entries of the Tools > Plug-ins, File, View and Help menus: the power plan's export asks for its
                 // report, the thermal bridge module asks for its file, the solar plants' widget shows.
+                // (in the thermal bridge detail view that File/New shows)
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
                 PopupMenuTool plugIns = (PopupMenuTool)Menu(toolbars, "ToolsMenu").Tools["PlugIns"];
                 Assert.Contains(ProgramWindow.Answering("Cancel", () => window.InvokeToolClickEvent(Entry(plugIns, "Power Plan").Key)),
                     box => box.Contains("PowerPlan.lst"));
