@@ -33,6 +33,7 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		const string InsideBoundaryLine = "eacbf90c-7165-42d9-a6b0-25ba0ce875d8";
 		const string OutsideBoundaryLine = "fe580961-fa92-4bf2-a95b-3b046e2741ef";
 		const string MeshAndCalculate = "a2d9c9ef-38a4-4af2-8be1-8de6abac9724";
+		const string UValueSection = "d0e49760-dce1-11d5-98e9-00104b7a562d";
 
 		/// <summary>A new thermal bridge detail (File/New), its category's tools shown.</summary>
 		internal static PsiDetailElement NewDetail(MDIParent window)
@@ -105,9 +106,11 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		}
 
 		/// <summary>The drawn wall's areas carry their materials, and its L2D is the one-dimensional value
-		/// 1 / (Rsi + d/λ... + Rse).</summary>
+		/// 1 / (Rsi + d/λ... + Rse). A U-value section put on its inside surface (the tool's polygon picks the
+		/// edge) cuts across both layers, so its U is that value too, and the recalculated psi = L2D - U·l of
+		/// the plain wall is about 0.</summary>
 		[Fact]
-		public void DrawnAreasWithBoundariesGiveTheWallsCoupling()
+		public void DrawnAreasWithBoundariesAndAUValueSectionGiveTheWallsPsi()
 		{
 			ProgramWindow.Run(window =>
 			{
@@ -120,8 +123,20 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				Assert.Equal(0.04, insulation.SuperProps.Lambda);
 				Assert.Equal(2, objects.OfType<BoundaryElement>().Count());
 				Assert.True(detail.IsCalculated());
-				double l2d = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
-				Assert.Equal(l2d, detail.ResultsPsiCalc.Value_L2D, 2);
+				double u = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
+				Assert.Equal(u, detail.ResultsPsiCalc.Value_L2D, 2);
+
+				window.InvokeToolClickEvent(UValueSection);
+				foreach (double[] p in new[] { new[] { -0.05, -0.05 }, new[] { 0.05, -0.05 }, new[] { 0.05, 1.05 }, new[] { -0.05, 1.05 }, new[] { -0.05, -0.05 } })
+					ProgramWindow.Point(p[0], p[1]);
+				UValueSectionElement section = detail.Foil.BaseObjectList.Cast<object>().OfType<UValueSectionElement>().Single();
+				Assert.Equal(1.0, section.UValProps.UValueLenght, 6);
+				Assert.Equal(u, section.UValProps.UValue, 3);
+
+				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
+				double l2d = detail.ResultsPsiCalc.Value_L2D;
+				Assert.Equal(l2d - u * 1.0, detail.ResultsPsiCalc.Value_Psi, 3);
+				Assert.True(Math.Abs(detail.ResultsPsiCalc.Value_Psi) < 0.01, "psi " + detail.ResultsPsiCalc.Value_Psi);
 			});
 		}
 

@@ -2,6 +2,7 @@ using System;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
 using Torvolio.CyMath;
+using Torvolio.CyMath.Collections;
 using Torvolio.CyMath.Geo2D;
 using Torvolio.PrilaZo;
 using Brivelin.PlugIns.PsiTherm.Elements.Boundarys;
@@ -36,8 +37,8 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 		}
 
 		/// <summary>
-		/// Gives each outline edge whose both ends the filter takes a free boundary, and with
-		/// withUValue a U-value section of its length as well.
+		/// Gives each outline edge whose both ends the filter takes a free boundary, or with
+		/// withUValue a U-value section across the material standing for the edge's length.
 		/// </summary>
 		internal static void CreateBoundaries(PsiDetailElement detail, Predicate<Vector2> inside, bool withUValue)
 		{
@@ -60,12 +61,20 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 							Vector2 p2 = contour.Points[(i + 1) % count];
 							if (!inside(p1) || !inside(p2))
 								continue;
+							if (withUValue)
+							{
+								// The section cuts across the material from the edge's middle to the far
+								// surface (its layers give the U-value); it stands for the edge's length.
+								Vector2 start = (p1 + p2) * 0.5;
+								Vector2 end = FarSurface(detail.BoundContur, start, p2 - p1);
+								if (end != null)
+									detail.CreateUValueSection(start, end, data.name2, p1.GetDistanceTo(p2), 1.0);
+								continue;
+							}
 							Poly2 edge = new Poly2();
 							edge.AddPoint(new Vector2(p1));
 							edge.AddPoint(new Vector2(p2));
 							detail.CreateHeatBoundary(BoundaryType.free, edge, data.color, data.name2, data.psiTemp, data.psiRs, data.fTemp, data.fRs);
-							if (withUValue)
-								detail.CreateUValueSection(p1, p2, data.name2, p1.GetDistanceTo(p2), 1.0);
 						}
 					}
 				}
@@ -74,6 +83,43 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			{
 				Logging.Log(null, ex.StackTrace, LoggingType.Error);
 			}
+		}
+
+		/// <summary>
+		/// The first point of the outline met going from a point of an edge square to the edge
+		/// into the material, or null.
+		/// </summary>
+		private static Vector2 FarSurface(Poly2ExList outline, Vector2 start, Vector2 edgeDirection)
+		{
+			Vector2 d = edgeDirection.Normalized();
+			Vector2 normal = new Vector2(-d.y, d.x);
+			foreach (double side in new double[] { 1.0, -1.0 })
+			{
+				Vector2 n = normal * side;
+				double nearest = double.MaxValue;
+				foreach (Poly2Ex poly in outline)
+					foreach (Poly2 contour in poly.Contours)
+						for (int i = 0; i < contour.Points.Count; i++)
+						{
+							Vector2 a = contour.Points[i];
+							Vector2 ab = contour.Points[(i + 1) % contour.Points.Count] - a;
+							double det = ab.x * n.y - ab.y * n.x;
+							if (Math.Abs(det) < 1e-12)
+								continue;
+							Vector2 sa = a - start;
+							double t = (ab.x * sa.y - ab.y * sa.x) / det;
+							double u = (n.x * sa.y - n.y * sa.x) / det;
+							if (t > 1e-6 && t < nearest && u >= -1e-9 && u <= 1 + 1e-9)
+								nearest = t;
+						}
+				if (nearest == double.MaxValue)
+					continue;
+				Vector2 middle = start + n * (nearest / 2);
+				foreach (Poly2Ex poly in outline)
+					if (poly.IsPointInside(middle))
+						return start + n * nearest;
+			}
+			return null;
 		}
 	}
 }

@@ -7,9 +7,8 @@ using Torvolio.CyMath.Geo2D;
 namespace Brivelin.PlugIns.PsiTherm.Elements
 {
 	/// <summary>
-	/// Puts boundary conditions with U-value sections on the surfaces of a detail: each edge of
-	/// the material outline inside the picked polygon gets a free boundary and a U-value section
-	/// of its length.
+	/// Puts U-value sections on the surfaces of a detail: each edge of the material outline inside
+	/// the picked polygon gets a U-value section across the material, standing for the edge's length.
 	/// </summary>
 	public class ToolCreateElementsCreateSurfaceWithU : ToolPolygon
 	{
