@@ -106,11 +106,9 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 		}
 
 		/// <summary>The drawn wall's areas carry their materials, and its L2D is the one-dimensional value
-		/// 1 / (Rsi + d/λ... + Rse). A U-value section put on its inside surface (the tool's polygon picks the
-		/// edge) cuts across both layers, so its U is that value too, and the recalculated psi = L2D - U·l of
-		/// the plain wall is about 0.</summary>
+		/// 1 / (Rsi + d/λ... + Rse).</summary>
 		[Fact]
-		public void DrawnAreasWithBoundariesAndAUValueSectionGiveTheWallsPsi()
+		public void DrawnAreasWithBoundariesGiveTheWallsCoupling()
 		{
 			ProgramWindow.Run(window =>
 			{
@@ -123,21 +121,93 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 				Assert.Equal(0.04, insulation.SuperProps.Lambda);
 				Assert.Equal(2, objects.OfType<BoundaryElement>().Count());
 				Assert.True(detail.IsCalculated());
-				double u = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
-				Assert.Equal(u, detail.ResultsPsiCalc.Value_L2D, 2);
+				double l2d = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
+				Assert.Equal(l2d, detail.ResultsPsiCalc.Value_L2D, 2);
+			});
+		}
 
+		/// <summary>A concrete strip (0.1 m) through the wall's insulation is a thermal bridge. The U-value section
+		/// tool's polygon picks the inside surface: its section cuts across the undisturbed wall (the wall's
+		/// one-dimensional U, for the surface's 1 m), and the program's psi = L2D - U·l is that of an independent
+		/// finite-volume solution of the same detail on a 0.5 cm grid.</summary>
+		[Fact]
+		public void AConcreteStripThroughTheInsulationGivesThePsiOfAnIndependentGrid()
+		{
+			ProgramWindow.Run(window =>
+			{
+				PsiDetailElement detail = NewDetail(window);
+				foreach (double[] r in new[] { new[] { 0.0, 0.0, 0.2, 1.0 }, new[] { 0.2, 0.7, 0.36, 0.8 } })
+				{
+					window.InvokeToolClickEvent(RectangularArea);
+					UseMaterial("Beiblatt 2 - Stahlbeton");
+					ProgramWindow.Point(r[0], r[1]);
+					ProgramWindow.Point(r[2], r[3]);
+				}
+				foreach (double[] y in new[] { new[] { 0.0, 0.7 }, new[] { 0.8, 1.0 } })
+				{
+					window.InvokeToolClickEvent(PolygonalArea);
+					UseMaterial("Beiblatt 2 - Dämmung");
+					foreach (double[] p in new[] { new[] { 0.2, y[0] }, new[] { 0.36, y[0] }, new[] { 0.36, y[1] }, new[] { 0.2, y[1] }, new[] { 0.2, y[0] } })
+						ProgramWindow.Point(p[0], p[1]);
+				}
+				SetBoundaryDefaults(0, 20.0, 0.13);
+				SetBoundaryDefaults(1, -5.0, 0.04);
+				window.InvokeToolClickEvent(InsideBoundaryLine);
+				ProgramWindow.Point(0.0, 0.0);
+				ProgramWindow.Point(0.0, 1.0);
+				window.InvokeToolClickEvent(OutsideBoundaryLine);
+				ProgramWindow.Point(0.36, 0.0);
+				ProgramWindow.Point(0.36, 1.0);
+				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
 				window.InvokeToolClickEvent(UValueSection);
 				foreach (double[] p in new[] { new[] { -0.05, -0.05 }, new[] { 0.05, -0.05 }, new[] { 0.05, 1.05 }, new[] { -0.05, 1.05 }, new[] { -0.05, -0.05 } })
 					ProgramWindow.Point(p[0], p[1]);
+				double u = 1.0 / (0.13 + 0.2 / 2.3 + 0.16 / 0.04 + 0.04);
 				UValueSectionElement section = detail.Foil.BaseObjectList.Cast<object>().OfType<UValueSectionElement>().Single();
 				Assert.Equal(1.0, section.UValProps.UValueLenght, 6);
 				Assert.Equal(u, section.UValProps.UValue, 3);
-
 				ProgramWindow.Answering(OkButCalculation, () => window.InvokeToolClickEvent(MeshAndCalculate));
-				double l2d = detail.ResultsPsiCalc.Value_L2D;
-				Assert.Equal(l2d - u * 1.0, detail.ResultsPsiCalc.Value_Psi, 3);
-				Assert.True(Math.Abs(detail.ResultsPsiCalc.Value_Psi) < 0.01, "psi " + detail.ResultsPsiCalc.Value_Psi);
+
+				double psi = GridCoupling(0.005, 0.36, 1.0, (x, y) => x < 0.2 || (y > 0.7 && y < 0.8) ? 2.3 : 0.04, 0.13, 0.04) - u * 1.0;
+				// the grid gives 0.557 (0.558 on a 0.25 cm grid), the program's mesh about 0.565
+				Assert.InRange(detail.ResultsPsiCalc.Value_Psi, psi - 0.015, psi + 0.015);
 			});
+		}
+
+		/// <summary>The coupling (W/mK) of a width × height detail, conducting λ(x, y), between an inside surface
+		/// at x = 0 (Rsi) and an outside surface at x = width (Rse), its top and bottom adiabatic: a finite-volume
+		/// grid of cells h wide, solved by over-relaxation.</summary>
+		static double GridCoupling(double h, double width, double height, Func<double, double, double> lambda, double rsi, double rse)
+		{
+			int nx = (int)Math.Round(width / h), ny = (int)Math.Round(height / h);
+			double[,] l = new double[nx, ny], t = new double[nx, ny];
+			for (int i = 0; i < nx; i++)
+				for (int j = 0; j < ny; j++)
+					l[i, j] = lambda((i + 0.5) * h, (j + 0.5) * h);
+			Func<double, double, double> g = (a, b) => 1.0 / (0.5 / a + 0.5 / b);
+			double change = 1;
+			for (int iteration = 0; iteration < 100000 && change > 1e-10; iteration++)
+			{
+				change = 0;
+				for (int i = 0; i < nx; i++)
+					for (int j = 0; j < ny; j++)
+					{
+						double sum = 0, sumT = 0, c;
+						if (i == 0) { c = h / (rsi + 0.5 * h / l[i, j]); sum += c; sumT += c * 1.0; }
+						else { c = g(l[i, j], l[i - 1, j]); sum += c; sumT += c * t[i - 1, j]; }
+						if (i == nx - 1) { c = h / (rse + 0.5 * h / l[i, j]); sum += c; }
+						else { c = g(l[i, j], l[i + 1, j]); sum += c; sumT += c * t[i + 1, j]; }
+						if (j > 0) { c = g(l[i, j], l[i, j - 1]); sum += c; sumT += c * t[i, j - 1]; }
+						if (j < ny - 1) { c = g(l[i, j], l[i, j + 1]); sum += c; sumT += c * t[i, j + 1]; }
+						double next = t[i, j] + 1.9 * (sumT / sum - t[i, j]);
+						change = Math.Max(change, Math.Abs(next - t[i, j]));
+						t[i, j] = next;
+					}
+			}
+			double q = 0;
+			for (int j = 0; j < ny; j++)
+				q += h / (rsi + 0.5 * h / l[0, j]) * (1.0 - t[0, j]);
+			return q;
 		}
 
 		/// <summary>Settings > thermal bridge settings shows the plug-in's panel; its short PDF report of the calculated
