@@ -18,12 +18,18 @@ namespace Torvolio.CyCore.Settings
 
 		public UnitSettings() : base()
 		{
+			this.units = CopyGlobalUnits();
+		}
+
+		private static Unit[] CopyGlobalUnits()
+		{
 			Unit[] globalUnits = GlobalConfig.Units ?? new Unit[0];
-			this.units = new Unit[globalUnits.Length];
+			Unit[] copy = new Unit[globalUnits.Length];
 			for (int i = 0; i < globalUnits.Length; i++)
 			{
-				this.units[i] = globalUnits[i] != null ? new Unit(globalUnits[i]) : null;
+				copy[i] = globalUnits[i] != null ? new Unit(globalUnits[i]) : null;
 			}
+			return copy;
 		}
 
 		public UnitSettings(UnitSettings source) : base(source)
@@ -37,7 +43,16 @@ namespace Torvolio.CyCore.Settings
 		/// </summary>
 		public Unit[] Units
 		{
-			get { return this.units; }
+			get
+			{
+				// The application's settings are made when its class is first touched, which may come before
+				// GlobalConfig has made the units: they take them on first use then.
+				if (this.units.Length == 0)
+				{
+					this.units = CopyGlobalUnits();
+				}
+				return this.units;
+			}
 		}
 
 		public UnitFlags Flags
@@ -65,8 +80,8 @@ namespace Torvolio.CyCore.Settings
 				return;
 			}
 
-			target.units = new Unit[this.units.Length];
-			for (int i = 0; i < this.units.Length; i++)
+			target.units = new Unit[this.Units.Length];
+			for (int i = 0; i < this.Units.Length; i++)
 			{
 				target.units[i] = this.units[i] != null ? new Unit(this.units[i]) : null;
 			}
@@ -86,7 +101,7 @@ namespace Torvolio.CyCore.Settings
 				return false;
 			}
 
-			for (int i = 0; i < this.units.Length; i++)
+			for (int i = 0; i < this.Units.Length; i++)
 			{
 				if (this.units[i] != null)
 				{
@@ -107,7 +122,7 @@ namespace Torvolio.CyCore.Settings
 				return false;
 			}
 
-			for (int i = 0; i < this.units.Length; i++)
+			for (int i = 0; i < this.Units.Length; i++)
 			{
 				if (this.units[i] != null)
 				{
