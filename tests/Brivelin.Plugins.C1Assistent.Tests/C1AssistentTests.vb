@@ -125,8 +125,8 @@ Public Class C1AssistentTests
                 Next
             End Sub)
     End Sub
-    ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one (in the
-    ''' construction tab shown) shows its details, OK opens its detail in the builder of its area; Cancel closes the form
+    ''' <summary>The supplement 2 form lists the entries of its navigation data in each of its five trees; selecting one (in
+    ''' another construction tab than the one shown first) shows its details, OK opens its detail in the builder of its area; Cancel closes the form
     ''' without opening one.</summary>
     <Fact>
     Public Sub Supplement2FormListsEntriesAndOpensTheChosenDetail()
@@ -145,8 +145,10 @@ Public Class C1AssistentTests
                                 counts.Add(CType(Find(f, name), AdvTree).Nodes.Count)
                             Next
                             If counts(1) = 0 Then f.Close() : Return Nothing
-                            ' the entry of the construction tab shown (the others' trees get no window under Mono until shown)
+                            ' the user shows the next construction tab and chooses its first entry
                             Dim tabs = CType(Find(f, "TabControlBauweise"), DevComponents.DotNetBar.SuperTabControl)
+                            tabs.SelectedTabIndex = (tabs.SelectedTabIndex + 1) Mod tabs.Tabs.Count
+                            System.Windows.Forms.Application.DoEvents()
                             Dim tree = ProgramWindow.AllControls(tabs.SelectedTab.AttachedControl).OfType(Of AdvTree)().Single()
                             chosen = tree.Nodes(0).Text
                             tree.SelectedNode = tree.Nodes(0)
