@@ -145,9 +145,10 @@ Public Class C1AssistentTests
                                 counts.Add(CType(Find(f, name), AdvTree).Nodes.Count)
                             Next
                             If counts(1) = 0 Then f.Close() : Return Nothing
-                            ' the user shows the next construction tab and chooses its first entry
+                            ' the user clicks the next construction tab and chooses its first entry
                             Dim tabs = CType(Find(f, "TabControlBauweise"), DevComponents.DotNetBar.SuperTabControl)
-                            tabs.SelectedTabIndex = (tabs.SelectedTabIndex + 1) Mod tabs.Tabs.Count
+                            Dim strip = tabs.Controls.OfType(Of FlowLayoutPanel)().Single()
+                            CType(strip.Controls((tabs.SelectedTabIndex + 1) Mod tabs.Tabs.Count), Button).PerformClick()
                             System.Windows.Forms.Application.DoEvents()
                             Dim tree = ProgramWindow.AllControls(tabs.SelectedTab.AttachedControl).OfType(Of AdvTree)().Single()
                             chosen = tree.Nodes(0).Text
