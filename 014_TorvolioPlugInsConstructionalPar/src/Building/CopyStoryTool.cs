@@ -194,7 +194,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             else
             {
                 SaveCurrentPoint();
-                return Result.Done;
+                return Result.finished;
             }
         }
 
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 
             if (!aborted)
             {
-                if (result == Result.Done)
+                if (result == Result.finished)
                 {
                     SaveCurrentPoint();
                 }

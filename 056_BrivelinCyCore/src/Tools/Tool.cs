@@ -33,7 +33,17 @@ namespace Torvolio.CyCore.Tools
 			Point,
 			Object,
 			Abort,
-			Exit
+			Exit,
+			// 036_FenviVan/src/MelvaTix/Tools/ToolRectOnPlane.cs returns DONE where its twin
+			// 069_Brivelin/src/Brivelin/AECPlus/Tools/ToolRectOnPlane.cs returns Done (second corner).
+			DONE = Done,
+			// 037_DortaRo/src/DortaRo/Common/Tools/ToolEventSenderArgs.cs (TorvolioToolRectOnPlane)
+			// returns finished at that same spot.
+			finished = Done,
+			// 060_Torvolio/src/Torvolio/CaltaRa/Elements/Wall/MultiWallPlaneTool.cs returns
+			// FinishedWithResult where its twin 060_Torvolio/src/Brivelin/CyAEC/Elements/Wall/MultiWallPlaneTool.cs
+			// returns Done (TransferPoint and OnKeyDown, with a resulting object).
+			FinishedWithResult = Done
 		};
 
 		[Flags()]

@@ -74,7 +74,7 @@ namespace FenviVan.MelvaTix.Tools
                 else if  (this.Count > 1)
                 {
                     this.P2 = new Vector3(this.targetPoint);
-                    return Tool.Result.Done;
+                    return Tool.Result.DONE;
                 }
                
             }

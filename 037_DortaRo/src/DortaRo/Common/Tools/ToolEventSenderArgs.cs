@@ -574,7 +574,7 @@ namespace DortaRo.Common.Tools
           else if (Count > 1)
           {
              P2 = new Vector3(targetPoint);
-             return Result.Done;
+             return Result.finished;
           }
           return Result.Done;
        }

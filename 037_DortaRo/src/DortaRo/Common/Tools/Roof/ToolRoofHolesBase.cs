@@ -623,7 +623,7 @@ namespace DortaRo.Common.Tools.Roof
           if (this._surface != null)
           {
             BaseRoofDragg.CreateAndInsert(this.P1, this.P2, this.P3, this.Document, this.Foil, this.UndoTextRef, this._surface, this._roofDraggProperties);
-            return Result.Done;
+            return Result.finished;
           }
         }
         return Result.Done;

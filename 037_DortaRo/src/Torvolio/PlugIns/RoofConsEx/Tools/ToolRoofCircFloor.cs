@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
             prop.Props, objColl,
             undoText);
         }
-        return Result.Done;
+        return Result.finished;
       }
       return Result.GoOn;
     }

@@ -56,7 +56,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 return Result.GoOn;
             }
 
-            return Result.Object;
+            return Result.FinishedWithResult;
         }
 
         public override Tool.Result OnMouseMove(object sender, System.Windows.Forms.MouseEventArgs e, IViewMapGeo viewMap)
@@ -176,7 +176,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     return Result.GoOn;
                 }
 
-                return Result.Object;
+                return Result.FinishedWithResult;
             }
 
             return result;
