@@ -105,6 +105,24 @@ namespace Brivelin.PlugIns.PsiTherm.Tests
 			return detail;
 		}
 
+		/// <summary>A new detail's frame is drawn snappable: with the rectangular area tool running, the mouse two
+		/// pixels off the frame's corner puts the tool's point on the corner.</summary>
+		[Fact]
+		public void TheAreaToolSnapsToTheDetailsFrame()
+		{
+			ProgramWindow.Run(window =>
+			{
+				NewDetail(window);
+				window.InvokeToolClickEvent(RectangularArea);
+				View2D view = (View2D)window.ActiveMdiChild;
+				System.Drawing.Point corner = ((Torvolio.CyCore.ViewMap2D)view.ViewMap).WCtoDC(new Torvolio.CyMath.Vector3(0.5, 0.5, 0));
+				ProgramWindow.Mouse(view, "MouseMove", corner.X + 2, corner.Y + 2, MouseButtons.None);
+				Torvolio.CyMath.Vector3 point = CyApp.ActiveDocument.ToolStack.Peek().CurrentPoint;
+				Assert.Equal(0.5, point.x, 9);
+				Assert.Equal(0.5, point.y, 9);
+			});
+		}
+
 		/// <summary>The drawn wall's areas carry their materials, and its L2D is the one-dimensional value
 		/// 1 / (Rsi + d/λ... + Rse).</summary>
 		[Fact]

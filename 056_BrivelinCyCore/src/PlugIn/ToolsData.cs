@@ -23,15 +23,16 @@ namespace Torvolio.CyCore.PlugIn
 			StateButton = 3,
 			// the thermal bridge plug-in's tools
 			CommandButton = 4,
-			// the same kinds under the names of 075's window pieces: its AddPlugInTool makes a state button of
-			// ButtonWithState, a push button of ButtonWithoutState and a popup of Menu where 003's AddRibbonTool
-			// names StateButton, Button and PopUpMenu
+			// the same kinds under other names: AddPlugInTool of 075_TorvolioZenlaFen/src/mdiparent.7.cs:35-43 makes a
+			// state button of ButtonWithState, a push button of ButtonWithoutState and a popup of Menu where its copy,
+			// AddRibbonTool of 003_TorvolioZenlaFen/src/MDIParent.6.cs:24-28, names StateButton, Button and PopUpMenu
 			ButtonWithState = StateButton,
 			ButtonWithoutState = Button,
 			// a toggle of a toolbar (on/off): the Brivelin window makes a state button of it
 			ToggleSingle = 5,
 			Popup = 9,
-			// one kind under two spellings: 003's window reads PopupMenu and PopUpMenu for the same case
+			// one kind under two spellings: InsertPlugInTools of 002_BrivelinZenlaFen/src/MDIParent.6.cs:436 makes a
+			// popup of PopupMenu where its copy, 003's AddRibbonTool (MDIParent.6.cs:28), names PopUpMenu
 			PopupMenu = PopUpMenu,
 			PopUpMenu = 11,
 			Menu = PopUpMenu,
@@ -90,8 +91,9 @@ namespace Torvolio.CyCore.PlugIn
 			Sub,
 			/// <summary>The plan composition plug-in's tool of fused plans.</summary>
 			PostFused,
-			/// <summary>A popup holding a control: 003's window makes a PopupControlContainerTool of it where 075's
-			/// (MDIParent.5.cs, the same statement) names CustomContainer.</summary>
+			/// <summary>A popup holding a control: AddPopupSubTools of 003_TorvolioZenlaFen/src/MDIParent.4.cs:429 makes a
+			/// PopupControlContainerTool of it where its copy, ToolbarAddPopupToolSubTools of
+			/// 075_TorvolioZenlaFen/src/MDIParent.5.cs:362, names CustomContainer.</summary>
 			PopupControlContainerTool = CustomContainer,
 			/// <summary>A category tool whose checked state button is its selected sub tool (003 MDIParent.8.cs).</summary>
 			Category = 45,

@@ -555,13 +555,15 @@ namespace Torvolio.CyCore.V2D
 		/// <value><c>true</c> if snapable; otherwise, <c>false</c>.</value>
 		public virtual bool Snapable
 		{
-			get { return (behaviorFlags & V2DObjectBehaviorFlags.Snapable) != 0; }
+			// Snappable and SnapAllowed are the names under which roofs, solar areas, thermal bridge details and
+			// the DXF import set it.
+			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.Snappable | V2DObjectBehaviorFlags.SnapAllowed)) != 0; }
 			set 
 			{
 				if (value)
 					behaviorFlags |= V2DObjectBehaviorFlags.Snapable;
 				else
-					behaviorFlags &= ~V2DObjectBehaviorFlags.Snapable;
+					behaviorFlags &= ~(V2DObjectBehaviorFlags.Snapable | V2DObjectBehaviorFlags.Snappable | V2DObjectBehaviorFlags.SnapAllowed);
 			}
 		}
 

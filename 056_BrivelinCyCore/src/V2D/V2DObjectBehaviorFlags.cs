@@ -3,8 +3,7 @@ using System;
 namespace Torvolio.CyCore.V2D
 {
 	/// <summary>
-	/// How a 2D view object behaves: visible, selectable, snapable... The other names callers use for being
-	/// selectable or snapable stand for those flags.
+	/// How a 2D view object behaves: visible, selectable, snapable...
 	/// </summary>
 	[Flags]
 	public enum V2DObjectBehaviorFlags : long
@@ -26,6 +25,8 @@ namespace Torvolio.CyCore.V2D
 		AddToTopView = 1L << 13,
 		Angulable = 1L << 14,
 		CAN_MOVE = 1L << 15,
+		// CanBeSelected, IsSelectable and SelectAllowed stand for Selectable: every bit of the flags word is named
+		// by a built file, and no reader of the plan view picks by the selectable bit.
 		CanBeSelected = Selectable,
 		CantMove = 1L << 17,
 		CantRotPtM = 1L << 18,
@@ -50,7 +51,10 @@ namespace Torvolio.CyCore.V2D
 		Movable = 1L << 37,
 		MoveableToLayer = 1L << 38,
 		NotPrintable = 1L << 39,
-		ObjectTransformable = 1L << 40,
+		// 060_Torvolio/src/Brivelin/CyAEC/Elements/BaseRoofPanel.cs:212 inserts the roof panel's section mesh with
+		// Selectable | ObjectTransformable where its Torvolio copy (Torvolio/CaltaRa/Elements/BaseRoofPanel.cs:234)
+		// names ReplaceableObject | SelectableObject.
+		ObjectTransformable = ReplaceableObject,
 		ObofIgnoreDirection = 1L << 41,
 		ObofNoHighlighting = 1L << 42,
 		ObofResponsibleForDrawing = 1L << 43,
@@ -66,22 +70,23 @@ namespace Torvolio.CyCore.V2D
 		SelectAllowed = Selectable,
 		SelectByHatch = 1L << 54,
 		SelectableByDrawingLayer = 1L << 55,
+		// the same (see ObjectTransformable)
 		SelectableObject = Selectable,
 		Shadow = 1L << 57,
 		ShowBorder = 1L << 58,
 		SmoothScaling = 1L << 59,
-		SnapAllowed = Snapable,
-		Snappable = Snapable,
+		// Own bits, read with Snapable by V2DObject.Snapable (the plan view's snapping).
+		SnapAllowed = 1L << 40,
+		Snappable = 1L << 16,
 		Thickenable = 1L << 62,
 		UserEditable = 1L << 63,
-		VertexHandlesVisible = 1L << 16,
 		VisibleChangable = 1L << 33,
 		VisibleInLinework = 1L << 53,
 		VisisbleInFill = 1L << 56,
 		XY = 1L << 60,
 		// The flags that only the solar plants plug-in passes and that no code reads (not copied, extents by
 		// distance, constant line properties, not clippable, try the camera, cached transformed coordinates) share
-		// the one bit left: the 64 bits of the flags word are taken.
+		// one bit: the other 63 bits are named by built files.
 		NoCopy = 1L << 61,
 		DistanceExtents = 1L << 61,
 		ConstLineProps = 1L << 61,
@@ -90,6 +95,7 @@ namespace Torvolio.CyCore.V2D
 		CacheTransformCoordinates = 1L << 61,
 		All = ~None,
 		Default = Visible | Selectable | Snapable,
+		// the default flags under a second name (AECElement's measure lines, which are drawn only when visible)
 		DefaultFlags = Default,
 	}
 }

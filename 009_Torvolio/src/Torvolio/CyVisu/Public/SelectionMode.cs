@@ -25,7 +25,9 @@ namespace Torvolio.CyVisu.Public
 
         Wireframe,
 
-        // BoundingBox: the frame of the selected object's bounds
-        BoundingBox = Frame,
+        // BoundingBox: the same as Wireframe: the selection overlay that draws the selected node's bounds box
+        // tests BoundingBox in App/Rendering/SceneGraphRenderer.2.cs:892 (RenderNodeWithOverlays) and Wireframe in
+        // its other copy, SceneGraphRenderer.3.cs:69 (RenderNodeSurface).
+        BoundingBox = Wireframe,
     };
 }
