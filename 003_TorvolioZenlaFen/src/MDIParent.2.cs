@@ -316,7 +316,7 @@ namespace Torvolio.ZenlaFen
         {
             Document activeDoc = Application.ActiveDocument;
             BaseObjectCollList selObjs = null;
-            Modifications mods = Modifications.None;
+            Modifications mods = Modifications.NoModification;
             bool singleGroup = false;
             if (activeDoc != null)
             {

@@ -10,22 +10,30 @@ namespace Torvolio.CyCore
 	public enum Modifications
 	{
 		None = 0,
-		MoveX = 1 << 0,
-		MoveY = 1 << 1,
-		MoveZ = 1 << 2,
-		RotateX = 1 << 3,
-		RotateY = 1 << 4,
-		RotateZ = 1 << 5,
-		RotateInViewPlane = 1 << 6,
-		MirrorByAxis = 1 << 7,
-		MirrorByPlane = 1 << 8,
-		MirrowX = 1 << 9,
-		MirrowY = 1 << 10,
-		Delete = 1 << 11,
-		Copy = 1 << 12,
-		Transform = 1 << 13,
-		ChangeDrawingPriority = 1 << 14,
-		AssignProperties = 1 << 15,
+		// 075_TorvolioZenlaFen/src/MDIParent.4.cs starts the selection's flags at 0 where 003's MDIParent.2.cs
+		// starts them at NoModification
+		NoModification = None,
+		// The first 16 bits in the order of Document.GetSelectedObjectsModifications' list (056 Document.cs), as
+		// the first commit's numbers read them: 060 AECManager.4.cs asks (Modifications)4 or 8 and the parent of
+		// 12 for the objects that can be moved (MoveX, MoveY: the copies are moved in the plan, as the same filter
+		// in 014 CopyStoryTool.CreateList), 060 WallElementTool.cs passes 28 (Move) to AddToggleOffsets, as
+		// 060 ToolPlaceProfile.cs passes Move.
+		Delete = 1 << 0,
+		Copy = 1 << 1,
+		MoveX = 1 << 2,
+		MoveY = 1 << 3,
+		MoveZ = 1 << 4,
+		RotateX = 1 << 5,
+		RotateY = 1 << 6,
+		RotateZ = 1 << 7,
+		MirrorByAxis = 1 << 8,
+		MirrorByPlane = 1 << 9,
+		Transform = 1 << 10,
+		ChangeDrawingPriority = 1 << 11,
+		AssignProperties = 1 << 12,
+		MirrowX = 1 << 13,
+		MirrowY = 1 << 14,
+		RotateInViewPlane = 1 << 15,
 		Resize = 1 << 16,
 		Scale = 1 << 17,
 		Stretch = 1 << 18,
@@ -45,13 +53,19 @@ namespace Torvolio.CyCore
 		TranslateXY = MoveX | MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,
+		// 036 BaseDormerShape.GetMutationTool offers the dormer's move tool for Resize | Location, which
+		// Document.cs asks as GetMutationTool(MoveX | MoveY | MoveZ)
 		Location = Move,
+		// 037 BarNcBaseElement.IsMutableBy's last test, Orientation | Position, is Move | TranslateXY | Rotate in
+		// its copy 033 BarNcBaseElement.cs
 		Position = Move,
 		Rotate = RotateX | RotateY | RotateZ,
 		Rotated = Rotate,
 		all6 = Move | Rotate,
 		Orientation = Rotate | RotateInViewPlane,
 		Mirror = MirrorByAxis | MirrorByPlane,
+		// the mirror buttons: MirrorAble in 003 MDIParent.2.cs, CanBeMirrored in its copy 075 MDIParent.4.cs, read
+		// from the list of Document.GetSelectedObjectsModifications, whose mirroring is MirrorByAxis | MirrorByPlane
 		MirrorAble = Mirror,
 		CanBeMirrored = Mirror,
 		Resized = Resize,
