@@ -51,6 +51,11 @@ namespace Torvolio.CyCore
 		DistributeY = 1 << 30,
 		StretchPropagate = 1 << 31,
 		TranslateXY = MoveX | MoveY,
+		// 014 CopyStoryTool.CreateList takes the objects to copy with IsMutableBy(CopyPaste) || IsMutableBy(Duplicate)
+		// and no GetMutationParent(CopyPaste | Duplicate); its copy 060 AECManager.CopyFoil (the same steps of the
+		// story copy) asks (Modifications)4 || (Modifications)8 and the parent of 12
+		CopyPaste = MoveX,
+		Duplicate = MoveY,
 		Move = MoveX | MoveY | MoveZ,
 		Movable = Move,
 		// 036 BaseDormerShape.GetMutationTool offers the dormer's move tool for Resize | Location, which

@@ -300,9 +300,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         if (aec.IsPartOfTree)
                             continue;
                     }
-                    if (o.IsMutableBy(Modifications.Copy) || o.IsMutableBy(Modifications.Copy))
+                    if (o.IsMutableBy(Modifications.CopyPaste) || o.IsMutableBy(Modifications.Duplicate))
                     {
-                        if (o.GetMutationParent(Modifications.Copy | Modifications.Copy) != null) continue;
+                        if (o.GetMutationParent(Modifications.CopyPaste | Modifications.Duplicate) != null) continue;
                         objectsToCopy.Add(o);
                     }
                 }
