@@ -2145,7 +2145,9 @@ namespace Torvolio.CyCore
 					{
 					foreach (Modifications modification in Enum.GetValues(typeof(Modifications)))
 					{
-					if (!baseObject.IsMutableBy(modification))
+					// the flags one at a time: a combined value (Move, All...) that the object refuses for one of
+					// its flags would clear the others
+					if ((modification & (modification - 1)) == 0 && !baseObject.IsMutableBy(modification))
 						{
 						modifications &= ~modification;
 						}

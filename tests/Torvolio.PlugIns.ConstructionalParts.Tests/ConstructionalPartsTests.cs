@@ -5,6 +5,7 @@ using System.Linq;
 using System.Reflection;
 using System.Drawing;
 using System.Windows.Forms;
+using Infragistics.Win.UltraWinToolbars;
 using Torvolio.CyGUI.Controls;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
@@ -156,6 +157,34 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 BaseRailing railing = Inserted<BaseRailing>(view).Single();
                 Assert.Equal(2, railing.RailingProps.Path.Count);
                 AssertNear(new Vector3(4, 3, 0), railing.RailingProps.InputPoly.Points[2]);
+            });
+        }
+
+        /// <summary>A wall clicked in the plan is selected and brings up the window's edit tab with the buttons of
+        /// what a wall allows (moving, rotating, mirroring); it refuses stretching alone.</summary>
+        [Fact]
+        public void ASelectedWallGetsTheEditButtons()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                Vector3 start = map.DCtoWC(new Point(100, 200)), end = map.DCtoWC(new Point(300, 200));
+                ProgramWindow.Point(start.x, start.y);
+                ProgramWindow.Point(end.x, end.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Assert.Single(Inserted<BaseWall>(view));
+                Assert.False(wall.IsMutableBy(Modifications.Stretch));
+                // the click is taken once it is known to be no double click
+                Click(view, new Point(200, 200));
+                ProgramWindow.Wait(SystemInformation.DoubleClickTime + 300);
+                Assert.Same(wall, Assert.Single(CyApp.ActiveDocument.SelectedObjects.Cast<object>()));
+                UltraToolbarsManager bars = (UltraToolbarsManager)typeof(MDIParent).GetField("toolbarsManager", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(window);
+                Assert.True(bars.Ribbon.Tabs["RibbonEditSelection"].Visible);
+                Assert.True(bars.Tools["MoveSelection"].SharedProps.Enabled);
+                Assert.True(bars.Tools["RotateSelectionZAxis"].SharedProps.Enabled);
+                Assert.True(bars.Tools["MirrorAxis"].SharedProps.Enabled);
             });
         }
     }
