@@ -199,7 +199,7 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Side of the plane the point lies on (Above: the side the normal points to).
+    /// Side of the plane the point lies on (Positive: the side the normal points to).
     /// </summary>
     public Util.PlaneSide GetPlaneSide(Vector3 point)
     {
@@ -268,7 +268,7 @@ namespace Torvolio.CyMath
     public bool EnclosesBounds(Vector3 min, Vector3 max)
     {
       foreach (Vector3 corner in BoxCorners(min, max))
-        if (GetSide(corner) == Util.PlaneSide.Outside)
+        if (GetSide(corner) == Util.PlaneSide.Positive)
           return false;
       return true;
     }
@@ -283,7 +283,7 @@ namespace Torvolio.CyMath
       {
         Util.PlaneSide side = GetSide(corner);
         inside |= side == Util.PlaneSide.Inside;
-        outside |= side == Util.PlaneSide.Outside;
+        outside |= side == Util.PlaneSide.Positive;
       }
       return inside && outside;
     }
@@ -304,7 +304,7 @@ namespace Torvolio.CyMath
       double dist = GetDistance(point);
       if (Util.NearZero(dist))
         return Util.PlaneSide.On;
-      return dist > 0.0 ? Util.PlaneSide.Outside : Util.PlaneSide.Inside;
+      return dist > 0.0 ? Util.PlaneSide.Positive : Util.PlaneSide.Inside;
     }
 
     /// <summary>

@@ -23,6 +23,10 @@ namespace Torvolio.CyMath
       XY = 3,
       XZ = 4,
       YZ = 5,
+      // The first commit's Poly2/Poly3.GetPointMin/GetPointMax (073 Geo2D/Poly2.cs, Geo3D/Poly3.cs) know only
+      // XAxis, YAxis, ZAxis ("an unknown axis ... returns null"), and its callers read the point they return for
+      // X, Y, Z (060 Brivelin/CyAEC/Elements/BaseSurfaceArea.cs:654-665 GetPointMin(Util.AxisType.Z).z, 014
+      // Openings/SillPropertiesPage.cs:312 GetPointMax(AxisType.Y).y): the names are the same axes.
       XAxis = X,
       YAxis = Y,
       ZAxis = Z,
@@ -41,12 +45,22 @@ namespace Torvolio.CyMath
       Positive = 5,
       Negative = 6,
       AbsGeqTwo = 7,
-      Undefined = None,
+      // CCW and CW: the twin copies of BaseRoofPanel (060 Brivelin/CyAEC/Elements/BaseRoofPanel.cs:481, 748 and
+      // Torvolio/CaltaRa/Elements/BaseRoofPanel.cs:527, 770) set CounterClockwise/Clockwise where the other sets CCW/CW.
       CCW = CounterClockwise,
       CW = Clockwise,
       // named by the surface editor
       UpDown = 8,
       DownUp = 9,
+      Undefined = 10,
+      // the twin BaseGridRowElement copies pass Undefined (060 Brivelin/CyAEC/Elements/BaseGridRowElement.Properties.cs:140)
+      // where the other passes AntiClockwise (Torvolio/CaltaRa/Elements/BaseGridRowElement.cs:144) to ProfileH.GetPoly3
+      AntiClockwise = Undefined,
+      // the twin BaseGridProperties copies set CW (060 Brivelin/CyAEC/Elements/Grids/BaseGridProperties.cs:500, 536)
+      // where the other sets Reverse (Torvolio/CaltaRa/Elements/Grids/BaseGridProperties.cs:772, 817)
+      Reverse = Clockwise,
+      // named by the facade grid's column and row elements (060 Torvolio/CaltaRa/Elements/Wall/FacadeGrid)
+      AllWindingRules = 11,
     }
 
     /// <summary>
@@ -58,23 +72,24 @@ namespace Torvolio.CyMath
       PlaneXY = 1,
       PlaneXZ = 2,
       PlaneYZ = 3,
+      // 014 Openings/HoleToolPolygon.cs:182-189 flattens "to xy plane" with Flatten(Util.PlaneType.XY), which only
+      // the PlaneXY case of the first commit's Poly3.Flatten (073 Geo3D/Poly3.cs) does.
       XY = PlaneXY,
-      XZ = PlaneXZ,
-      YZ = PlaneYZ,
+      XZ = 4,
+      YZ = 5,
     }
 
     /// <summary>
-    /// Side of a plane a point lies on (inside = against the normal).
+    /// Side of a plane a point lies on (inside = against the normal, positive = the side the normal points to).
     /// </summary>
     public enum PlaneSide
     {
       On = 0,
       Inside = 1,
-      Outside = 2,
-      Below = Inside,
-      Above = Outside,
-      Positive = Outside,
-      Negative = Inside,
+      Positive = 2,
+      // Plane.GetPlaneSide answers the side the normal points to both to 014 Openings/HoleToolUtil.cs:41, which
+      // tests Above, and to 022 Solid.cs:590, which tests Positive; one answer can only be both under one value.
+      Above = Positive,
     }
 
     /// <summary>
@@ -82,10 +97,13 @@ namespace Torvolio.CyMath
     /// </summary>
     public enum VectorSide
     {
+      // 0: the twin RoofMountingResult copies test GetLocation(..) != 0 (060 Brivelin/CyAEC/Elements/RoofPanels/
+      // RoofMountingResult.cs:1234) where the other tests != Util.VectorSide.On (Torvolio/CaltaRa/.../RoofMountingResult.cs:867)
       On = 0,
       Left = 1,
       Right = 2,
-      None = On,
+      // on the line, as Line2.GetLocation(Vector2) tells its caller (060 BaseWall.4.cs:861)
+      None = 3,
     }
 
     #endregion // ENUMS

@@ -93,6 +93,14 @@ namespace Torvolio.CyMath.Tests
     }
 
     [Fact]
+    public void GridRowProfileKeepsTheWindingItWasDrawnWith()
+    {
+      // BaseGridRowElement asks for AntiClockwise, where its Brivelin copy asks for Undefined: the profile is not turned.
+      Poly3 profile = new Profile2(Square(false)).GetPoly3(true, Util.WindingRule.AntiClockwise);
+      Assert.Equal(Util.WindingRule.Clockwise, new Poly2(profile, Util.AxisType.Z).Winding);
+    }
+
+    [Fact]
     public void InflateGrowsACounterClockwiseSquare()
     {
       Poly2 p = Square(true);

@@ -26,6 +26,14 @@ namespace Torvolio.CyMath.Geo2D
       InsideLine2 = 4,
       /// <summary>The point lies on neither segment, only on the infinite lines.</summary>
       Outer = 5,
+      // IntersectionTwoLines answers every caller, and each outcome can only carry one value, which the callers
+      // test under names of their own. Parallel lines apart: None (060 Wall/WallIntersector.2.cs), Parallel
+      // (WallIntersector.3.cs, WallLayoutIntersector.cs), NoIntersection (Brivelin/CyAEC/.../WallIntersector.cs,
+      // joined into WallIntersector.15.cs), BarallelLineIntersection (WallIntersector.5.cs). One line: Collinear
+      // (WallLayoutIntersector.cs), LinesCollinear (WallIntersector.9.cs), OverLap (WallIntersector.4.cs). The
+      // point on both segments: InsideBoth (073 Geo2D/Poly2.cs:2393), Intersection (WallIntersector.3.cs, .16,
+      // Model/BStory_General.cs), Intersect (WallIntersector.4.cs, .6, .7), LineIntersection (WallIntersector.5.cs),
+      // Normal (056 ViewMan2D.cs:1521), LinesIntersectAtOnePoint (WallIntersector.9.cs).
       Parallel = None,
       NoIntersection = None,
       LinesCollinear = Collinear,
@@ -44,11 +52,15 @@ namespace Torvolio.CyMath.Geo2D
     public enum PolyRelationType
     {
       /// <summary>Apart, neither overlapping nor inside each other.</summary>
-      PolyOutPoly = 0,
+      // 0: 060 Wall/WallIntersector.18.cs:886-898, "Polygons with no relation give None", tests
+      // RelationTwoPolygons(..) == default(Intersection2.PolyRelationType).
+      None = 0,
       /// <summary>Not apart: one polygon lies inside the other or their outlines cross.</summary>
       PolyInsidePoly = 1,
-      None = PolyOutPoly,
-      NonOverLap = PolyOutPoly,
+      // RelationTwoPolygons answers apart outlines to every caller with one value: PolyOutPoly to
+      // WallIntersector.cs:78, None to WallIntersector.2.cs:982, NonOverLap to WallIntersector.4.cs:309.
+      PolyOutPoly = None,
+      NonOverLap = None,
     }
 
     #endregion // ENUMS

@@ -14,15 +14,22 @@ namespace Torvolio.CyMath.Geo2D
     #region ENUMS
 
     /// <summary>
-    /// Result of IntersectLine: the infinite lines meet (Completed), the point lies on both
-    /// segments (SegmentsIntersect, only from the overload with a tolerance) or they are
-    /// parallel (Failed).
+    /// Result of IntersectLine: the infinite lines meet (Completed; LinesIntersect from the
+    /// overload with a tolerance), the point lies on both segments (SegmentsIntersect, only from
+    /// the overload with a tolerance) or they are parallel (Failed).
     /// </summary>
     public enum IntersectLineResult
     {
+      // 0: 036 ProjectionEdge.cs:360, 370 test IntersectLine(line, point) == default(Line2.IntersectLineResult).
       Failed = 0,
       Completed = 1,
       SegmentsIntersect = 2,
+      LinesIntersect = 3,
+      // IntersectLine(line, point) answers parallel lines to every caller with one value, which each caller
+      // tests under its own name (Failed: 060 BMeasureMulti.cs:337; None: StairCurve.cs:1274; NoIntersection:
+      // ab/UsefulFormulas.cs:136; No_Intersection: 036 EavesCap.cs:395; eReturnNone: TiePiece.cs:456; ilr_Null:
+      // 029 RafterPage.cs:651; eNotFound: 036 Section.cs:275; eLinesParallel: Crease.cs:1156), and the overload
+      // with a tolerance the same to 056 ToolIntersectionPoint.cs:103 (NoIntersection) and StairCurve.cs:130 (None).
       None = Failed,
       NoIntersection = Failed,
       No_Intersection = Failed,
@@ -30,7 +37,8 @@ namespace Torvolio.CyMath.Geo2D
       ilr_Null = Failed,
       eNotFound = Failed,
       eLinesParallel = Failed,
-      LinesIntersect = Completed,
+      // IntersectLine(line, point) answers meeting lines with one value, tested as Completed by 060
+      // BMeasureMulti.cs:341 and as Intersecting by BaseWall.2.cs:394 and ad/B.cs:1284.
       Intersecting = Completed,
     }
 
@@ -356,11 +364,12 @@ namespace Torvolio.CyMath.Geo2D
     }
 
     /// <summary>
-    /// Side of the infinite line the point lies on (On within the default tolerance).
+    /// Side of the infinite line the point lies on (None within the default tolerance).
     /// </summary>
     public Util.VectorSide GetLocation(Vector2 point)
     {
-      return this.GetLocation(point, Util.Epsilon);
+      Util.VectorSide side = this.GetLocation(point, Util.Epsilon);
+      return side == Util.VectorSide.On ? Util.VectorSide.None : side;
     }
 
     /// <summary>

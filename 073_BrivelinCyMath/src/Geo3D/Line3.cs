@@ -368,11 +368,11 @@ namespace Torvolio.CyMath.Geo3D
       double up, flat;
       switch (plane)
       {
-        case Util.PlaneType.PlaneXZ:
+        case Util.PlaneType.XZ:
           up = d.y;
           flat = Math.Sqrt(d.x * d.x + d.z * d.z);
           break;
-        case Util.PlaneType.PlaneYZ:
+        case Util.PlaneType.YZ:
           up = d.x;
           flat = Math.Sqrt(d.y * d.y + d.z * d.z);
           break;

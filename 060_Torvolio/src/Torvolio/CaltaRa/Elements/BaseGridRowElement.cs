@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Elements
 	       if (Math.Abs(borderLine.p1.y - fieldArray.BorderLines[1].p1.y) < Util.fEps ||
 		   gridElement == null || gridElement.Rows[gridElement.Rows.Count - 1] == this)
 	       {
-		  Poly3 profilePoly = ProfileH.GetPoly3(true, Util.WindingRule.CounterClockwise);
+		  Poly3 profilePoly = ProfileH.GetPoly3(true, Util.WindingRule.AntiClockwise);
 		  profilePoly.Scale(rowProps.ProfileScale.x, rowProps.ProfileScale.y, rowProps.ProfileScale.z);
 		  profilePoly.Rotate(profilePoly.GetCenter(), Vector3.unitZ, Math.PI / 2);
 		  profilePoly.Translate(borderLine.p1);

@@ -769,7 +769,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 					{
 						foreach (Poly2 current3 in poly2List)
 						{
-							current3.Revert();
+							current3.Winding = WindingRule.Reverse;
 						}
 					}
 					else
@@ -814,7 +814,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 									continue;
 								}
 								Poly2 reversedOpening = new Poly2(opening);
-								reversedOpening.Revert();
+								reversedOpening.Winding = WindingRule.Reverse;
 								poly2List5 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, poly2Ex2, new Poly2List
 								{
 									reversedOpening

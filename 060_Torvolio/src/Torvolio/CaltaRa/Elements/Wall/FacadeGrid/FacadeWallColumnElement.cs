@@ -82,7 +82,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             {
                 foreach (var fieldBorder in this.fieldArray.FieldBorders)
                 {
-                    var profile1Poly3 = ProfileV.GetPoly3(true, WindingRule.None);
+                    var profile1Poly3 = ProfileV.GetPoly3(true, WindingRule.AllWindingRules);
                     // Scales the profile's flat height to the facade depth; for example, a height
                     // of 0.05 with a thickness of 0.2 gives a Y factor of 4.
                     profile1Poly3.Scale(1, thickness / profile1Poly3.FlatHeight, 1);

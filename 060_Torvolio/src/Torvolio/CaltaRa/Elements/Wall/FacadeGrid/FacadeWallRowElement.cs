@@ -83,7 +83,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                 foreach (Line3 fieldBorder in this.fieldArray.FieldBorders)
                 {
                     Solid solid1 = new Solid();
-                    Poly3 profile1Poly3 = ProfileH.GetPoly3(true, WindingRule.None);
+                    Poly3 profile1Poly3 = ProfileH.GetPoly3(true, WindingRule.AllWindingRules);
                     // Height is scaled to the thickness plus 0.002; for example, thickness 0.2
                     // over a flat height of 0.1 gives a factor of 2.02.
                     profile1Poly3.Scale(1, (0.002 + thickness) / profile1Poly3.FlatHeight, 1);
