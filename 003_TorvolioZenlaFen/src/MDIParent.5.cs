@@ -504,37 +504,40 @@ namespace Torvolio.ZenlaFen
         {
             Torvolio.CyCore.Application.MDIParent = this;
 
-            var cyFileType1 = IOManager.IORegistry[CyFileType.Document];
+            var cyFileType1 = IOManager.IORegistry[CyFileType.CyDocument];
             cyFileType1.Loaders.Add(new DocumentLoader());
             cyFileType1.Writers.Add(new DocumentWriter());
-            // the document manager opens and saves documents through the register of TORVOLIODocument
-            var torvolioDocument = IOManager.IORegistry[CyFileType.TORVOLIODocument];
-            torvolioDocument.Loaders.Add(new DocumentLoader());
-            torvolioDocument.Writers.Add(new DocumentWriter());
             // files dropped on the window open when the register of XFLR5 reads them; the start wizard lists the
             // projects of the register of Project
             IOManager.IORegistry[CyFileType.XFLR5].Loaders.Add(new DocumentLoader());
             IOManager.IORegistry[CyFileType.Project].Loaders.Add(new DocumentLoader());
 
-            var cyFileType2 = IOManager.IORegistry[CyFileType.Symbol];
+            var cyFileType2 = IOManager.IORegistry[CyFileType.Cy2DSymbol];
             cyFileType2.Loaders.Add(new SymbolLoader());
             cyFileType2.Writers.Add(new SymbolWriter());
+            // the chimney and the line pages pick symbols with the loaders of Symbol3D and BinaryFile
+            foreach (CyFileType symbolFileType in new[] { CyFileType.Symbol3D, CyFileType.BinaryFile })
+                IOManager.IORegistry[symbolFileType].Loaders.Add(new SymbolLoader());
 
-            var cyFileType3 = IOManager.IORegistry[CyFileType.Export];
+            var cyFileType3 = IOManager.IORegistry[CyFileType.CyExport];
             cyFileType3.Writers.Add(new ReportWriter(new ReportData(), false));
+            // the report writer's save dialog offers the writers of Export (ReportWriter.GetExportFile)
+            IOManager.IORegistry[CyFileType.Export].Writers.Add(cyFileType3.Writers[0]);
 
-            var cyFileType4 = IOManager.IORegistry[CyFileType.ReportTemplate];
+            var cyFileType4 = IOManager.IORegistry[CyFileType.CyExportTemplate];
             cyFileType4.Loaders.Add(new ReportTemplateLoader());
 
             var cyFileType5 = IOManager.IORegistry[CyFileType.BrasaVelLibrary];
             cyFileType5.Loaders.Add(new Torvolio.BrasaVelLibrary.Loader());
             cyFileType5.Writers.Add(new Torvolio.BrasaVelLibrary.Writer());
 
-            var cyFileType6 = IOManager.IORegistry[CyFileType.ObjectGroups];
+            var cyFileType6 = IOManager.IORegistry[CyFileType.CyObjectGroup];
             cyFileType6.Loaders.Add(new ObjectGroupLoader());
             cyFileType6.Writers.Add(new ObjectGroupWriter());
-            // dropped on a view, object groups are mesh data files placed by their category's tool
-            IOManager.IORegistry[CyFileType.MeshData].Loaders.Add(new ObjectGroupLoader());
+            // dropped on a view, object groups are mesh data files placed by their category's tool; the catalog's
+            // group pages find their loader in the registers of CyGroup and Group
+            foreach (CyFileType groupFileType in new[] { CyFileType.MeshData, CyFileType.CyGroup, CyFileType.Group })
+                IOManager.IORegistry[groupFileType].Loaders.Add(new ObjectGroupLoader());
 
             AECManager.Initialize();
 

@@ -73,7 +73,7 @@ namespace Torvolio.CyCatalog
 			// open the object file and add object to preview
 			if(System.IO.Path.GetExtension(m_ObjectFile) == ".cyo")
 			{
-				ObjectGroupLoader pogLoader = IOManager.IORegistry[CyFileType.ObjectGroups].FindLoaderByExtension(m_ObjectFile) as ObjectGroupLoader;
+				ObjectGroupLoader pogLoader = IOManager.IORegistry[CyFileType.ObjectGroup].FindLoaderByExtension(m_ObjectFile) as ObjectGroupLoader;
 				PersistentObjectGroup pog = null;
 				if(pogLoader != null)
 				{

@@ -130,7 +130,7 @@ namespace Torvolio.CyCatalog
 		protected override void OnInitDialog(object sender, CyInitDialogEventArgs e) {
 			objectFile = new TorvolioFile();
 			objectFile.Read(DataPath);
-			ObjectGroupLoader loader = IOManager.IORegistry[CyFileType.ObjectGroups].FindLoaderByExtension(DataPath) as ObjectGroupLoader;
+			ObjectGroupLoader loader = IOManager.IORegistry[CyFileType.CyGroup].FindLoaderByExtension(DataPath) as ObjectGroupLoader;
 			PersistentObjectGroup result = null;
 			// Without a group loader for the extension nothing is previewed and the size fields
 			// keep their defaults, while chunk editing still works on objectFile.

@@ -417,7 +417,7 @@ namespace Torvolio.CyCatalog
 
          //Fence muss vorher geladen werden
          ILoaderPreviewNodeProvider previewNodeLoader =
-            IOManager.IORegistry[CyFileType.Fences].FindLoaderByExtension(fileName)
+            IOManager.IORegistry[CyFileType.Visu].FindLoaderByExtension(fileName)
             as ILoaderPreviewNodeProvider;
 
          // Without a preview loader for the file extension the previous object stays in the

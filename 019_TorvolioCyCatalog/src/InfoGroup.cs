@@ -976,7 +976,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             // adjust dialog icon
             this.Icon = VersionResources.AppIcon;
 
-            ObjectGroupLoader objectLoader = IOManager.IORegistry[CyFileType.ObjectGroups].FindLoaderByExtension(fileName) as ObjectGroupLoader;
+            ObjectGroupLoader objectLoader = IOManager.IORegistry[CyFileType.Group].FindLoaderByExtension(fileName) as ObjectGroupLoader;
             PersistentObjectGroup pog = null;
             if (objectLoader != null)
             {

@@ -444,7 +444,7 @@ namespace Torvolio.CyCatalog
             this.Icon = VersionResources.AppIcon;
             // Only loaders that can supply a preview node are used; otherwise the preview and
             // currentFileName keep the previous object.
-            ILoaderPreviewNodeProvider obj = IOManager.IORegistry[CyFileType.Railings]
+            ILoaderPreviewNodeProvider obj = IOManager.IORegistry[CyFileType.Cg2FileExtension3]
                 .FindLoaderByExtension(fileName) as ILoaderPreviewNodeProvider;
 
             if (obj != null)

@@ -932,7 +932,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				IORegister _moduleBB2IORegister = new IORegister(Strings.strModuleBB2FileDescription);
 				// The loaders are copied from the script registry at this moment. Loaders added to
 				// that registry later are not picked up.
-				_moduleBB2IORegister.Loaders.AddRange(IOManager.IORegistry[CyFileType.Graphics2D].Loaders);
+				_moduleBB2IORegister.Loaders.AddRange(IOManager.IORegistry[CyFileType.Script].Loaders);
 				// The default path comes from the module path for the reference calculation type.
 				int defPathIndex = _moduleBB2IORegister.DefaultPaths.AddPath(PsiModuleSymbol.GetPath(ePsiThermModuleCalcType.reference));
 				_moduleBB2IORegister.UpdateSupportedFileTypes();

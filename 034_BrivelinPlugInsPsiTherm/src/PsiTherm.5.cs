@@ -579,7 +579,7 @@ namespace Brivelin.PlugIns.PsiTherm
 								//PsiDetail & Module
 								if (docName.Length > 0)
 								{
-									CyUtil_IO_IORegister reg = CyUtil_IO_IOManager.IORegistry[CyUtil_IO_CyFileType.Document];
+									CyUtil_IO_IORegister reg = CyUtil_IO_IOManager.IORegistry[CyUtil_IO_CyFileType.cyFile];
 									// The last used path takes priority and the user path is the
 									// fallback. When both are empty the method returns and the
 									// document stays unnamed.

@@ -96,8 +96,10 @@ namespace Torvolio.PlugIns.DxfImport
             acadApplication = ((IOdaHostApp3)odaHostApp).Application;
             AcadDrawingLoader acadDrawingLoader = new AcadDrawingLoader();
             IOManager.IORegistry[CyFileType.Graphics2D].Loaders.Add(acadDrawingLoader);
-            // a drawing read back from a document hands its import data to the loader of the Import register
-            IOManager.IORegistry[CyFileType.Import].Loaders.Add(acadDrawingLoader);
+            // a drawing read back from a document hands its import data to the loader of the Import register; the
+            // thermal bridge calculation reads its modules with the loaders of Script
+            foreach (CyFileType drawingFileType in new[] { CyFileType.Import, CyFileType.Script })
+                IOManager.IORegistry[drawingFileType].Loaders.Add(acadDrawingLoader);
             // Registers BAcadDrawing as a base object type under the 2D graphics category so
             // imported drawings can be stored and recognised as their own type.
             Application.RegisterBaseObjectType(Torvolio.CyCore.ResourceHelper.GetString("strCatGraphics2D"), typeof(BAcadDrawing),

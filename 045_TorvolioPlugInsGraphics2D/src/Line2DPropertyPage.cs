@@ -577,7 +577,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		view2DControl.HideLineWidth = false;
 		resources.ApplyResources(view2DControl, "view2DControl");
 		view2DControl.Name = "view2DControl";
-		pickSymbol.FileType = CyFileType.Symbol;
+		pickSymbol.FileType = CyFileType.BinaryFile;
 		resources.ApplyResources(pickSymbol, "pickSymbol");
 		pickSymbol.Name = "pickSymbol";
 		pickSymbol.Path = "\\*";

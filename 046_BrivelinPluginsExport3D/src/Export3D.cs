@@ -233,7 +233,7 @@ namespace Brivelin.Plugins.Export3D
             FileTypeDescription desc = sender.Description;
             // The file dialog is set up with this entry's writer and file type, so the chosen path
             // matches the format of the clicked entry.
-            CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Mesh, writer, desc);
+            CySaveFileDialog dlg = new CySaveFileDialog(CyFileType.Model3D, writer, desc);
             if (dlg.ShowDialog() != DialogResult.OK)
                 return;
             Export3DOptions exportDlg = new Export3DOptions();

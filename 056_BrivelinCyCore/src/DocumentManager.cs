@@ -648,7 +648,7 @@ namespace Torvolio.CyCore
 				// Preview info for an existing file is held only while this document is saved and
 				// is disposed straight after, so it never carries over to the next document.
 				if (File.Exists(doc.DocumentFileName))
-					this.mPreviewInfo = TorvolioFile.CreatePreviewInfo(doc.DocumentFileName, CyFileType.Document);
+					this.mPreviewInfo = TorvolioFile.CreatePreviewInfo(doc.DocumentFileName, CyFileType.TORVOLIODocument);
 
             // TrySave returns true when the user cancels, so the remaining documents are skipped
             // and true is returned as "aborted"; this is the opposite sense to SaveDocument.

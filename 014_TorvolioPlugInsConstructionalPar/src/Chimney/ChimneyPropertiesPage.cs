@@ -354,9 +354,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             
             try
             {
-                CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Symbol);
+                CyOpenFileDialog dlg = new CyOpenFileDialog(CyFileType.Symbol3D);
                 // The file dialog starts in the default folder registered for 3D symbols.
-                dlg.InitialFolder = new FileSystemFolder(IOManager.IORegistry[CyFileType.Symbol].DefaultPaths.GetDefaultPath());
+                dlg.InitialFolder = new FileSystemFolder(IOManager.IORegistry[CyFileType.Symbol3D].DefaultPaths.GetDefaultPath());
                 if (dlg.ShowDialog() == DialogResult.OK)
                 {
                     props.SymbolFile = dlg.ChosenFile;

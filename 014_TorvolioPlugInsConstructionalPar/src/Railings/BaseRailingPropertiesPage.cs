@@ -412,11 +412,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     this.railingCatalogSelector.Category = CatalogCategoryType.Objects;
                     this.railingCatalogSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Railings];
                     this.objectFileSelector.Category = CatalogCategoryType.Objects;
-                    this.objectFileSelector.File = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetAbsolutePath(this.props.ObjFile);
+                    this.objectFileSelector.File = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetAbsolutePath(this.props.ObjFile);
                     this.finalFileSelector.Category = CatalogCategoryType.Objects;
                     this.finalFileSelector.File = Path.Combine(GlobalConfig.CatalogPath, this.props.FinalFile);
                     this.customFillingSelector.Category = CatalogCategoryType.Objects;
-                    IORegister triangularGridIO = IOManager.IORegistry[CyFileType.Mesh];
+                    IORegister triangularGridIO = IOManager.IORegistry[CyFileType.TriangularGrid];
                     this.customFillingSelector.File = triangularGridIO.DefaultPaths.GetAbsolutePath(@"*Aussen\Haus\Balkon\Fuellung\fuellung1.cyg");
                 }
                 finally
@@ -1270,7 +1270,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
         void pictureBox5_FilesChanged(object sender, FileChangedEventArgs e)
         {
             // The object path is stored relative to the default triangular grid paths.
-            this.props.ObjFile = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetRelativePath(objectFileSelector.File);
+            this.props.ObjFile = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetRelativePath(objectFileSelector.File);
             OnDialogPageChanged(sender, e);
         }
 
@@ -1289,7 +1289,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
         void finalFileSelector_FilesChanged(object sender, FileChangedEventArgs e)
         {
-            this.props.FinalFile = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetRelativePath(finalFileSelector.File);
+            this.props.FinalFile = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetRelativePath(finalFileSelector.File);
             OnDialogPageChanged(sender, e);
         }
 
@@ -1415,7 +1415,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             // The same handler serves both buttons. The final object button edits FinalFile, and
             // the segment object button edits ObjFile.
             bool end = sender == this.finalObjectButton;
-            CyOpenFileDialog objectfile = new CyOpenFileDialog(CyFileType.Mesh);
+            CyOpenFileDialog objectfile = new CyOpenFileDialog(CyFileType.TriangularGrid);
             objectfile.InitialFolder = new FileSystemFolder(Path.GetDirectoryName(Path.Combine(GlobalConfig.CatalogPath, end ? this.props.FinalFile : this.props.ObjFile)));
             if (DialogResult.OK == objectfile.ShowDialog(CyCore.Application.MDIWindow))
             {
@@ -1428,7 +1428,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             }
             // This runs whether the dialog was confirmed or cancelled, and sets FinalFile again
             // from the final file selector as a relative path.
-            props.FinalFile = IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetRelativePath(finalFileSelector.File);
+            props.FinalFile = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetRelativePath(finalFileSelector.File);
         }
 
         #endregion

@@ -36,9 +36,9 @@ namespace Torvolio.PrilaZo
         // mesh objects' files): each has a register of its own with the object folders.
         private static readonly CyFileType[] ObjectFileTypes = { CyFileType.CyAsciiFile, CyFileType.G3DFileType, CyFileType.Object3D,
             CyFileType.InteriorObjects, CyFileType.ModelData, CyFileType.SymbolFile3D, CyFileType.SceneNode3DFile, CyFileType.ObjectsD3D, CyFileType.ObjectFile };
-        // The names the program's files read the texture and material folders under (the fill bitmaps, the fences'
-        // textures, the object converter's materials).
-        private static readonly CyFileType[] ImageFileTypes = { CyFileType.BitmapFile, CyFileType.Bitmap };
+        // The names the program's files read the texture and material folders under (the fill bitmaps, the
+        // diagnostics' texture index, the object converter's materials).
+        private static readonly CyFileType[] ImageFileTypes = { CyFileType.BitmapFile, CyFileType.Map };
         private static readonly CyFileType[] MaterialFileTypes = { CyFileType.MaterialFile };
 
         #region Const
@@ -681,7 +681,8 @@ namespace Torvolio.PrilaZo
             foreach (CyFileType objectFileType in ObjectFileTypes)
                 IOManager.IORegistry[objectFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             // the catalog's objects are its meshes and scenes (.cyg), found under these types too
-            IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
+            foreach (CyFileType meshFileType in new[] { CyFileType.Mesh, CyFileType.TriangularGrid, CyFileType.Geometry, CyFileType.Sweep, CyFileType.DirectX, CyFileType.CyFile, CyFileType.Model3D })
+                IOManager.IORegistry[meshFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Mesh_3D].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Scene].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Image].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
@@ -693,15 +694,12 @@ namespace Torvolio.PrilaZo
             // Projects, patterns and report templates are registered without a display name and as
             // user-defined locations. The Catalog entries carry localized names.
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
-            IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
-            IOManager.IORegistry[CyFileType.Project].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
+            foreach (CyFileType projectFileType in new[] { CyFileType.Project, CyFileType.DAT })
+                IOManager.IORegistry[projectFileType].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathProjects", "Projects"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.Graphics2D].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogGraphics2D"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.ObjectGroups].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjectGroups"), PathLocation.Catalog); 
-            // the window hands the catalog its folders from the registers of the catalog's file types
-            IOManager.IORegistry[CyFileType.CyObjectFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathObjects", "Objects"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjects"), PathLocation.Catalog);
-            IOManager.IORegistry[CyFileType.CyTextureFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
-            IOManager.IORegistry[CyFileType.CyMaterialFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathMaterials", "Materials"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogMaterials"), PathLocation.Catalog);
-            IOManager.IORegistry[CyFileType.CyGraphics2DFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathGraphics2D", "Graphics2D"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogGraphics2D"), PathLocation.Catalog);
+            // the window hands the catalog its textures and object groups folders from these registers
+            IOManager.IORegistry[CyFileType.Texture].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathTextures", "Textures"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogTextures"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.CyObjectGroupFile].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.ReadOnly, ResourceHelper.GetString("strCatalogObjectGroups"), PathLocation.Catalog);
             IOManager.IORegistry[CyFileType.Pattern].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathPatterns", "Patterns"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
             IOManager.IORegistry[CyFileType.ReportTemplate].DefaultPaths.AddSplittedPath(CatalogPath, GetExeConfigValue("Catalog-SubPathReportTemplates", "Templates"), PathFlags.ReadOnly, null, PathLocation.UserDefinedPath);
@@ -1136,7 +1134,8 @@ namespace Torvolio.PrilaZo
             if (string.IsNullOrEmpty(documentPath))
                 documentPath = ResourceHelper.GetString("strDefaultProjectsPath");
             IOManager.IORegistry[CyFileType.Document].DefaultPaths.UserPath = Path.Combine(appFilesDir, documentPath);
-            IOManager.IORegistry[CyFileType.TORVOLIODocument].DefaultPaths.UserPath = Path.Combine(appFilesDir, documentPath);
+            // the thermal bridge calculation names its details in the user's projects folder of cyFile
+            IOManager.IORegistry[CyFileType.cyFile].DefaultPaths.UserPath = Path.Combine(appFilesDir, documentPath);
 
             // Objects
             string objectsPath = ConfigurationManager.AppSettings["User-ObjectsPath"];

@@ -101,7 +101,7 @@ namespace Torvolio.CaltaRa
             {
                 // Custom file types are looked up by their numeric ID, all other file types by the
                 // enum value.
-                return _fileType == CyFileType.Custom
+                return _fileType == CyFileType.FileType_CustomType || _fileType == CyFileType.CustomData
                     ? IOManager.IORegistry[_fileTypeID]
                     : IOManager.IORegistry[_fileType];
             }

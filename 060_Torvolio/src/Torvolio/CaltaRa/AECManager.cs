@@ -149,6 +149,8 @@ public sealed partial class AECManager
 		iORegister2.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strProfileDetailsFormat;
 		iORegister2.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strProfileUnknown;
 		AECManager.DocumentHandling.CustomProfileFileTypeID = IOManager.IORegistry.Add(iORegister2);
+		// the roof mounting data find the profile files through the folders of Profile
+		IOManager.IORegistry[CyFileType.Profile].DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.None);
 		IORegister iORegister3 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strSolidFileDescription);
 		iORegister3.Loaders.Add(new SolidConstructionLoader());
 		iORegister3.Writers.Add(new SolidConstructionWriter());
@@ -177,7 +179,7 @@ public sealed partial class AECManager
 		// Railings, fences and symbols already have registry entries. Their loaders and writers
 		// are added to those existing entries, and their IDs are looked up with IndexOf rather
 		// than created with Add.
-		IORegister iORegister6 = IOManager.IORegistry[CyFileType.Railings];
+		IORegister iORegister6 = IOManager.IORegistry[CyFileType.BarRailing];
 		iORegister6.Loaders.Add(new RailingLoader());
 		iORegister6.Writers.Add(new RailingWriter());
 		iORegister6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.None);
@@ -185,7 +187,7 @@ public sealed partial class AECManager
 		iORegister6.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strRailingDetailsFormat;
 		iORegister6.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarRailingUnknown;
 		AECManager.DocumentHandling.CustomRailingFileTypeID = IOManager.IORegistry.IndexOf(iORegister6);
-		IORegister iORegister7 = IOManager.IORegistry[CyFileType.Fences];
+		IORegister iORegister7 = IOManager.IORegistry[CyFileType.BarFence];
 		iORegister7.Loaders.Add(new FenceLoader());
 		iORegister7.Writers.Add(new FenceWriter());
 		iORegister7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.None);
@@ -194,14 +196,17 @@ public sealed partial class AECManager
 		// Fences use the same unknown-format text as railings.
 		iORegister7.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarRailingUnknown;
 		AECManager.DocumentHandling.CustomFenceFileTypeID = IOManager.IORegistry.IndexOf(iORegister7);
+		// the catalog's railing and fence pages find these loaders in the registers of Cg2FileExtension3 and Visu
+		IOManager.IORegistry[CyFileType.Cg2FileExtension3].Loaders.Add(iORegister6.Loaders[0]);
+		IOManager.IORegistry[CyFileType.Visu].Loaders.Add(iORegister7.Loaders[0]);
 		IORegister iORegister8 = IOManager.IORegistry[CyFileType.Symbol];
 		iORegister8.Loaders.Add(new PowerSymbolLoader());
 		iORegister8.Writers.Add(new SymbolWriter());
 		// Power symbols are looked up under the catalog path rather than the AEC path, in a folder
 		// named after the current UI culture.
 		iORegister8.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.None);
-		// the power plan finds its symbols' files through the registers of these file types
-		foreach (CyFileType symbolFileType in new[] { CyFileType.SymbolFile, CyFileType.SymbolFile2D, CyFileType.V2DObject, CyFileType.Registered })
+		// the power plan, the chimney and the line pages find their symbols' files through the registers of these file types
+		foreach (CyFileType symbolFileType in new[] { CyFileType.SymbolFile, CyFileType.SymbolFile2D, CyFileType.V2DObject, CyFileType.Registered, CyFileType.Symbol3D, CyFileType.BinaryFile })
 			IOManager.IORegistry[symbolFileType].DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.None);
 		iORegister8.UpdateSupportedFileTypes();
 		iORegister8.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strPowerSymbolDetailsFormat;
@@ -212,7 +217,7 @@ public sealed partial class AECManager
 		// no object-group tool is mapped.
 		if (IOManager.IsInitialized)
 		{
-			AECCategory aECCategory = new AECCategory(AECCategoryType.DoorConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
+			AECCategory aECCategory = new AECCategory(AECCategoryType.DoorConstructions, CyFileType.CustomData, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
 			aECCategory.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.None);
 			aECCategory.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory);
@@ -220,7 +225,7 @@ public sealed partial class AECManager
 			aECCategory2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoors", "Doors"), PathFlags.None);
 			aECCategory2.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory2);
-			AECCategory aECCategory3 = new AECCategory(AECCategoryType.WindowConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
+			AECCategory aECCategory3 = new AECCategory(AECCategoryType.WindowConstructions, CyFileType.CustomData, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
 			aECCategory3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.None);
 			aECCategory3.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory3);
@@ -236,34 +241,34 @@ public sealed partial class AECManager
 			aECCategory5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRoofWindows", "RoofWindows"), PathFlags.None);
 			aECCategory5.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory5);
-			AECCategory aECCategory6 = new AECCategory(AECCategoryType.Layouts, CyFileType.Custom, AECManager.DocumentHandling.CustomLayoutFileTypeID);
+			AECCategory aECCategory6 = new AECCategory(AECCategoryType.Layouts, CyFileType.CustomData, AECManager.DocumentHandling.CustomLayoutFileTypeID);
 			aECCategory6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory6);
-			AECCategory aECCategory7 = new AECCategory(AECCategoryType.Profiles, CyFileType.Custom, AECManager.DocumentHandling.CustomProfileFileTypeID);
+			AECCategory aECCategory7 = new AECCategory(AECCategoryType.Profiles, CyFileType.CustomData, AECManager.DocumentHandling.CustomProfileFileTypeID);
 			aECCategory7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory7);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory7.DefaultPaths.GetDefaultPath(), aECCategory7);
-			AECCategory aECCategory8 = new AECCategory(AECCategoryType.SolidConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomSolidConstructionFileTypeID);
+			AECCategory aECCategory8 = new AECCategory(AECCategoryType.SolidConstructions, CyFileType.CustomData, AECManager.DocumentHandling.CustomSolidConstructionFileTypeID);
 			// This uses a different config key than the one used for the solid registration above.
 			// The two share the same fallback value, "Solids", so they only point to different
 			// folders when the config overrides one of the keys.
 			aECCategory8.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolids", "Solids"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory8);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory8.DefaultPaths.GetDefaultPath(), aECCategory8);
-			AECCategory aECCategory9 = new AECCategory(AECCategoryType.BarArrangement, CyFileType.Custom, AECManager.DocumentHandling.CustomBarArrangementFileTypeID);
+			AECCategory aECCategory9 = new AECCategory(AECCategoryType.BarArrangement, CyFileType.CustomData, AECManager.DocumentHandling.CustomBarArrangementFileTypeID);
 			aECCategory9.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory9);
-			AECCategory aECCategory10 = new AECCategory(AECCategoryType.Railings, CyFileType.Custom, AECManager.DocumentHandling.CustomRailingFileTypeID);
+			AECCategory aECCategory10 = new AECCategory(AECCategoryType.Railings, CyFileType.CustomData, AECManager.DocumentHandling.CustomRailingFileTypeID);
 			aECCategory10.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.None);
 			aECCategory10.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory10);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory10.DefaultPaths.GetDefaultPath(), aECCategory10);
-			AECCategory aECCategory11 = new AECCategory(AECCategoryType.Fences, CyFileType.Custom, AECManager.DocumentHandling.CustomFenceFileTypeID);
+			AECCategory aECCategory11 = new AECCategory(AECCategoryType.Fences, CyFileType.CustomData, AECManager.DocumentHandling.CustomFenceFileTypeID);
 			aECCategory11.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.None);
 			aECCategory11.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory11);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory11.DefaultPaths.GetDefaultPath(), aECCategory11);
-			AECCategory aECCategory12 = new AECCategory(AECCategoryType.PowerSymbols, CyFileType.Custom, AECManager.DocumentHandling.CustomPowerSymbolfileTypeID);
+			AECCategory aECCategory12 = new AECCategory(AECCategoryType.PowerSymbols, CyFileType.CustomData, AECManager.DocumentHandling.CustomPowerSymbolfileTypeID);
 			// The value read for "Catalog-SubPathGraphics2D" is used here as the name of another
 			// config key, and "Elektro" is the fallback. This is not the same path that was built
 			// for the symbol registration above.
@@ -277,11 +282,11 @@ public sealed partial class AECManager
 			IOManager.IOCategories.Add(aECCategory13);
 			// The object-group registry entry is refreshed before its category is created, and its
 			// details text is set right after the category is added.
-			IOManager.IORegistry[CyFileType.ObjectGroups].UpdateSupportedFileTypes();
+			IOManager.IORegistry[CyFileType.ObjectGroup].UpdateSupportedFileTypes();
 			AECCategory aECCategory14 = new AECCategory(AECCategoryType.ObjectGroups, CyFileType.MeshData, 11);
 			aECCategory14.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.None);
 			IOManager.IOCategories.Add(aECCategory14);
-			IOManager.IORegistry[CyFileType.ObjectGroups].FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strObjectGroupsPlural;
+			IOManager.IORegistry[CyFileType.ObjectGroup].FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strObjectGroupsPlural;
 			AECCategory aECCategory15 = new AECCategory(AECCategoryType.Blinds, CyFileType.DrawIdent);
 			// Blinds reuse the solar panel key and folder, so both categories share one default
 			// path.

@@ -78,7 +78,7 @@ namespace Torvolio.CyGUI
 		/// <param name="fileTypeID">fileTypeID</param>
 		/// <param name="loaderList">The LoaderList to show supported file formats based on</param>
 		public CyOpenFileDialog(int fileTypeID, LoaderList loaderList)
-			: this(CyFileType.Unknown, fileTypeID, null, loaderList, (FileTypeDescriptionList)null)
+			: this(CyFileType.UserDefined, fileTypeID, null, loaderList, (FileTypeDescriptionList)null)
 		{
 		}
 
@@ -103,7 +103,7 @@ namespace Torvolio.CyGUI
 
 			// A user-defined type with a non-negative id takes its title from the id registry
 			// entry; otherwise the enum entry is used.
-			if (fileType == CyFileType.Unknown && fileTypeID >= 0)
+			if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
 				Text = String.Format(titleformat, IOManager.IORegistry[fileTypeID].LocalizedFileTypeName);
 			else
 				Text = String.Format(titleformat,IOManager.IORegistry[fileType].LocalizedFileTypeName);
@@ -137,7 +137,7 @@ namespace Torvolio.CyGUI
 			// Stays null unless the id overload is used, which selects the enum registry below.
 			IORegister ioreg = null;
 
-            if (fileType == CyFileType.Unknown && fileTypeID >= 0)
+            if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
 				ioreg = IOManager.IORegistry[fileTypeID];
 
 			//If Filetype is UserDefined some fileTypeId overload must be used.

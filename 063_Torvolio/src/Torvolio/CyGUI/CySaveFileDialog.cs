@@ -83,7 +83,7 @@ namespace Torvolio.CyGUI
 		/// <param name="fileTypeID">fileTypeID</param>
 		/// <param name="writerList">The writer list.</param>
 		public CySaveFileDialog(int fileTypeID, WriterList writerList)
-			: this(CyFileType.Unknown, fileTypeID, null, writerList, null)
+			: this(CyFileType.UserDefined, fileTypeID, null, writerList, null)
 		{
 		}
 
@@ -110,13 +110,13 @@ namespace Torvolio.CyGUI
 
 			// Same title rule as the registry choice below: the id entry is used only for
 			// user-defined types with id >= 0.
-			if (fileType == CyFileType.Unknown && fileTypeID >= 0)
+			if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
 				Text = String.Format(titleformat, IOManager.IORegistry[fileTypeID].LocalizedFileTypeName);
 			else
 				Text = String.Format(titleformat, IOManager.IORegistry[fileType].LocalizedFileTypeName);
 
 			IORegister foo;
-			if (fileType == CyFileType.Unknown && fileTypeID >= 0)
+			if (fileType == CyFileType.UserDefined && fileTypeID >= 0)
 				foo = IOManager.IORegistry[fileTypeID];
 			else
 				foo = IOManager.IORegistry[fileType]; 

@@ -2310,6 +2310,9 @@ namespace Torvolio.CyVisu.Public
 					IOManager.IORegistry[CyFileType.Mesh].Writers.Add(new CYGObjectWriter());
 					// the views tell dropped scene node files by their own register (ViewMapGeo.IsDropableFile)
 					IOManager.IORegistry[CyFileType.SceneNode].Loaders.Add(new CygSceneNodeLoader());
+					// railings, fences and the converter read their .cyg files through these types' registers
+					foreach (CyFileType meshFileType in new[] { CyFileType.TriangularGrid, CyFileType.Geometry, CyFileType.Sweep, CyFileType.DirectX, CyFileType.CyFile })
+						IOManager.IORegistry[meshFileType].Loaders.Add(new CygSceneNodeLoader());
 
 					// Registering factories to create renderer implementations
 					ms_rendererFactories.Add(new BaseRendererFactory());

@@ -85,7 +85,7 @@ namespace Brivelin.PlugIns.ArConXmlImport
 
 			// The initial folder comes from the DAT register's default paths, not from this
 			// plug-in's register.
-			Torvolio.PrilaZo.IO.IORegister theDATRegister = Torvolio.PrilaZo.IO.IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.Document];
+			Torvolio.PrilaZo.IO.IORegister theDATRegister = Torvolio.PrilaZo.IO.IOManager.IORegistry[Torvolio.PrilaZo.IO.CyFileType.DAT];
 
 			// set initial directory to be the user open path
 			theDATRegister.DefaultPaths.GetDefaultPath();

@@ -403,7 +403,7 @@ namespace Torvolio.PlugIns.Diagnostics
                 txtMaterialCheck.AppendText(Environment.NewLine);
                 AppendText(txtMaterialCheck);
                 files = new StringCollection();
-                foreach (PathListItem path in IOManager.IORegistry[CyFileType.Texture].DefaultPaths)
+                foreach (PathListItem path in IOManager.IORegistry[CyFileType.Map].DefaultPaths)
                 {
                     sb.Remove(0, sb.Length);
                     sb.Append("Searching ");

@@ -41,40 +41,27 @@ namespace Torvolio.PrilaZo.IO {
         GenericData,
         Unknown = 98,
         Custom = 99,
-        // The other names the program's files give file types, each a type of its own. The numbers before
+        // The other names the program's files give file types, each a type of its own (but the names at the end). The numbers before
         // Unknown do not hold them all, so they follow Custom; custom file type IDs come after the last of them.
         All = 100,
         Archicad,
         ArchicadScene,
-        BarFence,
-        BarRailing,
         BinaryFile,
-        Bitmap,
         BitmapFile,
         Cg2FileExtension3,
         Common,
         Component2D,
         Configuration,
         CustomData,
-        Cy2DSymbol,
         CyAsciiFile,
         CyCore,
-        CyDoc,
-        CyDocument,
-        CyExport,
-        CyExportTemplate,
         cyFence,
         CyFile,
         cyFile,
-        CyGraphics2DFile,
         CyGroup,
-        CyLibrary,
         cyMaterial,
-        CyMaterialFile,
         CYN,
         cyObject,
-        CyObjectFile,
-        CyObjectGroup,
         cyObjectGroup,
         CyObjectGroupFile,
         cyProfile,
@@ -82,24 +69,18 @@ namespace Torvolio.PrilaZo.IO {
         cyRailing,
         cySymbol,
         cyTexture,
-        CyTextureFile,
         cyUnknown,
         CYX,
         DAT,
         DirectX,
         DwgDxfFile,
-        Ficus2DDocument,
-        Ficus2DSymbol,
-        FileType_CustomType,
         FillPatternText,
         G3DFileType,
         Geometry,
-        Graphic2D,
         Group,
         IGES,
         Import,
         InteriorObjects,
-        Library3D,
         LineStyleText,
         MacroHandledFile,
         Map,
@@ -111,13 +92,10 @@ namespace Torvolio.PrilaZo.IO {
         NoFile,
         Object3D,
         ObjectFile,
-        ObjectGroup,
         ObjectsD3D,
         ObjectSineVisuFile,
         ObjGroup,
-        Occ,
         Other,
-        Plugin,
         Profile,
         Project,
         Raster,
@@ -135,12 +113,59 @@ namespace Torvolio.PrilaZo.IO {
         TextFile,
         TextureData,
         TORVOLIO3D,
-        TORVOLIODocument,
         TriangularGrid,
         Undefined,
-        UserDefined,
         V2DObject,
         Visu,
-        XFLR5,
+        // Names that first-commit files show to be the same file type as another: the same statement in two
+        // versions of a file, or a value, names one type under both names.
+        // The document, symbol, report, report template, library and object group loaders/writers are registered
+        // under one name of each pair by 003_TorvolioZenlaFen/src/MDIParent.5.cs:385-403 and under the other by its
+        // version 075_TorvolioZenlaFen/src/MDIParent.6.cs:457-475 (and 065_BrivelinZenlaFen/src/MDIParent.5.cs:655-662,
+        // 002_BrivelinZenlaFen/src/MDIParent.6.cs:72-93).
+        CyDocument = Document,
+        Ficus2DDocument = Document,
+        Cy2DSymbol = Symbol,
+        Ficus2DSymbol = Symbol,
+        CyExport = Report,
+        CyExportTemplate = ReportTemplate,
+        CyLibrary = BrasaVelLibrary,
+        Library3D = BrasaVelLibrary,
+        CyObjectGroup = ObjectGroup,
+        // 060_Torvolio/src/Torvolio/CaltaRa/AECManager.cs:272 gives the object group category of ObjectGroup the
+        // file type ID 11, the number of ObjectGroups (a register is found by its file type's number).
+        ObjectGroup = ObjectGroups,
+        // 056_BrivelinCyCore/src/DocumentManager.cs:614 makes the preview info of a document file from the
+        // register of TORVOLIODocument, 056_BrivelinCyCore/src/Serialization/DocumentLoader.cs:78 from Document.
+        TORVOLIODocument = Document,
+        // 060_Torvolio/src/Torvolio/CaltaRa/AECManager.cs:171-182: "Railings, fences and symbols already have registry
+        // entries" (Railings and Fences of this enum) when it fills the registers of BarRailing and BarFence.
+        BarRailing = Railings,
+        BarFence = Fences,
+        // 003_TorvolioZenlaFen/src/MDIParent.cs:356-360 reads the catalog folders from these registers where its
+        // version 075_TorvolioZenlaFen/src/MDIParent.2.cs:294-297 (and 065's, 002's MDIParent.2.cs) reads them from
+        // Object (Occ), Texture, Material and Graphics2D (Graphic2D).
+        CyObjectFile = Object,
+        Occ = Object,
+        CyTextureFile = Texture,
+        CyMaterialFile = Material,
+        CyGraphics2DFile = Graphics2D,
+        Graphic2D = Graphics2D,
+        // 053_Torvolio/src/Torvolio/PlugIns/Converter/ConvControl.cs:1469,1478 sets a dropped file as a texture when
+        // its type is Bitmap, its version 041_Torvolio/src/Brivelin/PlugIns/Converter/ConvControl.cs:2551,2559 when Image.
+        Bitmap = Image,
+        // 003_TorvolioZenlaFen/src/MDIParentForm.cs:120 asks XFLR5 whether the program opens a file passed to it,
+        // its versions 075_TorvolioZenlaFen/src/MDIParent.13.cs:109 CyDoc, 002_BrivelinZenlaFen/src/MDIParent.11.cs:97 Any.
+        XFLR5 = Any,
+        CyDoc = Any,
+        // 060_Torvolio/src/Torvolio/CaltaRa/AECCategory.cs:97 finds a custom category's register by its ID when
+        // its file type is FileType_CustomType, as 039_Torvolio/src/Torvolio/PrilaZo/IO/FileTypeCategory.cs:116
+        // does when it is Custom.
+        FileType_CustomType = Custom,
+        // 063_Torvolio/src/Torvolio/CyGUI/CyFileDialog.cs:82,101: a file type with an ID is passed as Unknown;
+        // CyOpenFileDialog.cs:81 and CySaveFileDialog.cs:72 pass it as UserDefined, and CyFileDialog.cs:148 hands
+        // it on to FavListBox.Initialize, which reads it as Plugin (FavListBox.cs:73,77).
+        UserDefined = Unknown,
+        Plugin = Unknown,
     }
 }

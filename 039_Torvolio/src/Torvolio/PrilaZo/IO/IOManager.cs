@@ -313,7 +313,7 @@ namespace Torvolio.PrilaZo.IO
         {
             if (Enum.IsDefined(typeof(CyFileType), fileTypeID))
             {
-                return ((CyFileType)fileTypeID).ToString();
+                return IORegisterCollection.TypeName((CyFileType)fileTypeID);
             }
 
             return "Custom" + fileTypeID;

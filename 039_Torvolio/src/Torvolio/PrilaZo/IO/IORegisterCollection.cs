@@ -21,15 +21,30 @@ namespace Torvolio.PrilaZo.IO
                 IORegister register;
                 if (!this.registers.TryGetValue((int)fileType, out register))
                 {
-                    register = new IORegister(ResourceHelper.GetString("strFile" + fileType) ?? fileType.ToString());
-                    register.FileDetailsFormat = ResourceHelper.GetString("strDetailsFormat" + fileType) ?? string.Empty;
-                    register.UnknownFormat = ResourceHelper.GetString("strUnknown" + fileType) ?? string.Empty;
+                    string name = TypeName(fileType);
+                    register = new IORegister(ResourceHelper.GetString("strFile" + name) ?? name);
+                    register.FileDetailsFormat = ResourceHelper.GetString("strDetailsFormat" + name) ?? string.Empty;
+                    register.UnknownFormat = ResourceHelper.GetString("strUnknown" + name) ?? string.Empty;
                     this.registers.Add((int)fileType, register);
                     this.order.Add((int)fileType);
                 }
 
                 return register;
             }
+        }
+
+        /// <summary>The first declared name of a file type (ToString may answer one of its later aliases).</summary>
+        internal static string TypeName(CyFileType fileType)
+        {
+            foreach (System.Reflection.FieldInfo field in typeof(CyFileType).GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static))
+            {
+                if ((CyFileType)field.GetValue(null) == fileType)
+                {
+                    return field.Name;
+                }
+            }
+
+            return fileType.ToString();
         }
 
         /// <summary>Gets the register with the file type ID passed, or null.</summary>

@@ -1466,7 +1466,7 @@ namespace Torvolio.PlugIns.Converter
                 {
                     if (fileType == CyFileType.Material)
                         sceneNode.Material = SceneManager.LoadMaterial(strPath);
-                    if (fileType == CyFileType.Image)
+                    if (fileType == CyFileType.Bitmap)
                         sceneNode.Material.BaseTexture = SceneManager.LoadTexture(strPath);
                 }
             }
@@ -1475,7 +1475,7 @@ namespace Torvolio.PlugIns.Converter
 			{
                 if (fileType == CyFileType.Material)
                     subHit.Material = SceneManager.LoadMaterial(strPath);
-                if (fileType == CyFileType.Image)
+                if (fileType == CyFileType.Bitmap)
                     subHit.Material.BaseTexture = SceneManager.LoadTexture(strPath);
 			}
 			TorvolioPreview.Redraw();

@@ -165,7 +165,7 @@ namespace Torvolio.PlugIns.Converter
 			ISceneNodeLoader selectedLoader = null;
 			// Loaders that can load asynchronously are preferred. The second pass accepts any
 			// loader for the extension.
-			foreach (ILoader loader in IOManager.IORegistry[CyFileType.Mesh].Loaders) {
+			foreach (ILoader loader in IOManager.IORegistry[CyFileType.DirectX].Loaders) {
 				ISceneNodeLoader isceneNodeLoader = (ISceneNodeLoader)loader;
 				if (loader.SupportedFileTypes.IncludesExtension(extension) && isceneNodeLoader.AsynchronousSupport) {
 					selectedLoader = isceneNodeLoader;
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.Converter
 				}
 			}
 			if (selectedLoader == null) {
-				foreach (ILoader loader in IOManager.IORegistry[CyFileType.Mesh].Loaders) {
+				foreach (ILoader loader in IOManager.IORegistry[CyFileType.DirectX].Loaders) {
 					ISceneNodeLoader iSceneNodeLoader = (ISceneNodeLoader) loader;
 					if (loader.SupportedFileTypes.IncludesExtension(extension)) {
 						selectedLoader = iSceneNodeLoader;

@@ -237,7 +237,7 @@ namespace Torvolio.PlugIns.Converter
             // 
             // filePicker
             // 
-            this.filePicker.FileType = CyFileType.Mesh;
+            this.filePicker.FileType = CyFileType.CyFile;
             resources.ApplyResources(this.filePicker, "filePicker");
             this.filePicker.Name = "filePicker";
             this.filePicker.PathChanged += new System.EventHandler(this.OnFileInputFinished);

@@ -70,11 +70,11 @@ namespace Torvolio.WelneRel.Controls
         /// Initialisiert die FavListBox mit dem gleichen IORegister wie der angegebene CyFileType.
         /// </summary>
         /// <param name="fileType">Entspricht dem benutzen FileTyp.</param>
-        /// <param name="fileTypeID">ID des FileTyps. Wird nur benötigt wenn  <see cref="CyFileType.Unknown"/> gesetzt wird.</param>
+        /// <param name="fileTypeID">ID des FileTyps. Wird nur benötigt wenn  <see cref="CyFileType.Plugin"/> gesetzt wird.</param>
         public void Initialize(CyFileType fileType, int fileTypeID)
         {
             // A negative ID falls back to the lookup by file type, even for Plugin.
-            if (fileType == CyFileType.Unknown && fileTypeID >= 0)
+            if (fileType == CyFileType.Plugin && fileTypeID >= 0)
             {
                 ioRegister = IOManager.IORegistry[fileTypeID];
             }

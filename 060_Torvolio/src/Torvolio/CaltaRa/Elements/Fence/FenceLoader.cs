@@ -227,7 +227,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
 
         public static SceneNode LoadNode(byte[] objectData)
         {
-            ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Mesh].FindLoaderByExtension("x.cyg") as ISceneNodeLoader;
+            ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Sweep].FindLoaderByExtension("x.cyg") as ISceneNodeLoader;
             SceneNode node = null;
             if (loader != null)
             {

@@ -212,7 +212,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
     public static SceneNode LoadNode(byte[] objectData)
     {
-      ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Mesh].FindLoaderByExtension("x.cyg") as ISceneNodeLoader;
+      ISceneNodeLoader loader = IOManager.IORegistry[CyFileType.Geometry].FindLoaderByExtension("x.cyg") as ISceneNodeLoader;
 
       SceneNode result = null;
 

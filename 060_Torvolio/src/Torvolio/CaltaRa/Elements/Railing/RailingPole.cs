@@ -294,7 +294,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
     {
       get
       {
-        return Path.Combine(IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetRelativePath(IOManager.IORegistry[CyFileType.Mesh].DefaultPaths.GetDefaultPath()), Strings.strPoleDefaultFile);
+        return Path.Combine(IOManager.IORegistry[CyFileType.Geometry].DefaultPaths.GetRelativePath(IOManager.IORegistry[CyFileType.Geometry].DefaultPaths.GetDefaultPath()), Strings.strPoleDefaultFile);
       }
     }
 	}

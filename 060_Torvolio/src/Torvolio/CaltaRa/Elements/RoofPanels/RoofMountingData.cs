@@ -1583,7 +1583,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         /// <returns></returns>
         private static string ToAbsoluteProfilePath(string path)
         {
-            IORegister _reg = IOManager.IORegistry[AECManager.CustomProfileFileTypeID];
+            IORegister _reg = IOManager.IORegistry[CyFileType.Profile];
             if (_reg != null) {
                 return _reg.DefaultPaths.GetAbsolutePath(path);
             }
@@ -1605,7 +1605,7 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             // A path to a file that does not exist gives null, which callers treat as "keep the
             // previous value".
             if (File.Exists(path)) {
-                IORegister _reg = IOManager.IORegistry[AECManager.CustomProfileFileTypeID];
+                IORegister _reg = IOManager.IORegistry[CyFileType.Profile];
                 if (_reg != null) {
                     _path = _reg.DefaultPaths.GetRelativePath(path);
                     // A file outside the default folders cannot be made relative, so its full path
