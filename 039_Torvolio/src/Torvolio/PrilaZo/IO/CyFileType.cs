@@ -59,17 +59,12 @@ namespace Torvolio.PrilaZo.IO {
         CyFile,
         cyFile,
         CyGroup,
-        cyMaterial,
         CYN,
-        cyObject,
         cyObjectGroup,
         CyObjectGroupFile,
         cyProfile,
         cyProject,
         cyRailing,
-        cySymbol,
-        cyTexture,
-        cyUnknown,
         CYX,
         DAT,
         DirectX,
@@ -154,6 +149,14 @@ namespace Torvolio.PrilaZo.IO {
         // 053_Torvolio/src/Torvolio/PlugIns/Converter/ConvControl.cs:1469,1478 sets a dropped file as a texture when
         // its type is Bitmap, its version 041_Torvolio/src/Brivelin/PlugIns/Converter/ConvControl.cs:2551,2559 when Image.
         Bitmap = Image,
+        // 019_TorvolioCyCatalog/src/Catalog.cs (1380-1390, 2698-2711, 2738-2748) names the catalog's files by the names
+        // on the left where its version 019_TorvolioCyCatalog/src/Brivelin/CyCatalog/Catalog.cs (786-800, 2005-2020,
+        // 2061-2075) names them by those on the right.
+        cyObject = DwgDxfFile,
+        cyTexture = RGBTexture,
+        cyMaterial = MaterialText,
+        cySymbol = MacroHandledFile,
+        cyUnknown = Other,
         // 003_TorvolioZenlaFen/src/MDIParentForm.cs:120 asks XFLR5 whether the program opens a file passed to it,
         // its versions 075_TorvolioZenlaFen/src/MDIParent.13.cs:109 CyDoc, 002_BrivelinZenlaFen/src/MDIParent.11.cs:97 Any.
         XFLR5 = Any,
