@@ -52,5 +52,8 @@ namespace Torvolio.CyCore
 		Editable,
 		ReadyForSave,
 		ReadyForSaveAs,
+		/// <summary>The document explorer's building and story handling (no built file raises it; the callers
+		/// that insert a building list it in its environment themselves).</summary>
+		ObjectAdded,
 	}
 }

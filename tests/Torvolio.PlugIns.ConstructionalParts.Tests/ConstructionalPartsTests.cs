@@ -187,5 +187,54 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 Assert.True(bars.Tools["MirrorAxis"].SharedProps.Enabled);
             });
         }
+
+        /// <summary>"Copy current story" of the building category: its dialog takes the new story's level, a click in the
+        /// plan places the story's outline centre there; a new building gets a story at that level with copies of the
+        /// walls, moved from the drawn ones by the click's offset.</summary>
+        [Fact]
+        public void CopyStoryCopiesTheWallsToANewStoryAtTheChosenLevel()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                Torvolio.CaltaRa.Model.BEnvironment env = Torvolio.CaltaRa.AECManager.GetEnvironment(CyApp.ActiveDocument);
+                Torvolio.CaltaRa.Model.BStory source = env.CurrentBuilding.CurrentStory;
+                Func<Torvolio.CaltaRa.Model.BStory, List<BaseWall>> walls = story => story.Foils.BaseObjectList.Cast<BFoil>()
+                    .SelectMany(f => f.BaseObjectList.Cast<object>().OfType<BaseWall>()).ToList();
+                // the outline of the walls is the story's contour; its centre is the tool's reference point
+                Vector3 centre = new Vector3(source.GetOutlineContour().GetCenter());
+
+                // the building category chosen in the modification toolbar's category menu, then its tool
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                List<string> answered = ProgramWindow.Answering(form =>
+                {
+                    NumericEditor level = ProgramWindow.AllControls(form).OfType<NumericEditor>().FirstOrDefault(c => c.Name == "numNewLevel");
+                    if (level == null)
+                        return null;
+                    level.Value = 3.0;
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent(ResourceHelper.GetGuid("CopyStory").ToString()));
+                Assert.Single(answered);
+                ProgramWindow.Point(3, 12);
+
+                Assert.Equal(2, env.Buildings.Count);
+                Torvolio.CaltaRa.Model.BStory copy = Assert.Single(env.CurrentBuilding.Stories.Cast<Torvolio.CaltaRa.Model.BStory>());
+                Assert.Equal(3.0, copy.Level, 6);
+                Vector3 offset = new Vector3(3 - centre.x, 12 - centre.y, 3);
+                List<BaseWall> drawn = walls(source), copies = walls(copy);
+                Assert.Equal(4, copies.Count);
+                for (int i = 0; i < 4; i++)
+                {
+                    AssertNear(drawn[i].CenterLine.p1 + offset, copies[i].CenterLine.p1);
+                    AssertNear(drawn[i].CenterLine.p2 + offset, copies[i].CenterLine.p2);
+                }
+            });
+        }
     }
 }

@@ -294,7 +294,7 @@ namespace Torvolio.DalbeNia
 				}
 				#endregion
 			}
-			else if (args.Description == BaseObjectEventDescription.ObjectDocInserted)
+			else if (args.Description == BaseObjectEventDescription.ObjectAdded)
 			{
 				#region ObjectAdded
 				BBuilding build = args.Sender as BBuilding;

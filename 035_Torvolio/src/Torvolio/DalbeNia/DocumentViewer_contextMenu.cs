@@ -72,11 +72,8 @@ namespace Torvolio.DalbeNia
                     global::Torvolio.CaltaRa.Model.BStory story = new global::Torvolio.CaltaRa.Model.BStory(document,
                         (global::Torvolio.CaltaRa.Model.IAECModelNode) building, storyProps, building.Props.BaseLevel, true);
                     document.Insert((story), (environment).Foil, Document.UndoMode.None);
-                    // The inserts above have listed the building and its story already (the explorer's insert handling).
-                    if (!environment.Buildings.Contains(building))
-                        environment.AddBuilding(building);
-                    if (!building.Stories.Contains(story))
-                        building.AddStory(story);
+                    environment.AddBuilding(building);
+                    building.AddStory(story);
                     // Switches the active view to the new building's first foil so that drawing
                     // continues there.
                     global::Torvolio.CyCore.Application.ActiveView.ViewMap.ActiveFoil = building.CurrentStory.CurrentFoil;
