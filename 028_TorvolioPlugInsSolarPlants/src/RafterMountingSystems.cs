@@ -45,15 +45,15 @@ namespace Torvolio.PlugIns.SolarPlants
 				// profile a single vertical layer; with both profiles present the direction
 				// chooses the crossed variant, and anything else gives Undefined.
 				if ((roofSolarProps.ProfileDirection == MountingDirection.Horizontal) && mountingData.ProfileV == null)
-					return MountingSystemType.StandardHorizontalMounted;
+					return MountingSystemType.Horizontal;
 				else if ((roofSolarProps.ProfileDirection == MountingDirection.Vertical) && mountingData.ProfileH == null)
-					return MountingSystemType.StandardVerticalMounted;
+					return MountingSystemType.Vertical;
 				else if ((roofSolarProps.ProfileDirection == MountingDirection.Horizontal) && mountingData.ProfileH != null && mountingData.ProfileV != null)
-					return MountingSystemType.CrossRailsHorizontalMounted;
+					return MountingSystemType.HorizontalWithCross;
 				else if ((roofSolarProps.ProfileDirection == MountingDirection.Vertical) && mountingData.ProfileH != null && mountingData.ProfileV != null)
-					return MountingSystemType.CrossRailsVerticalMounted;
+					return MountingSystemType.VerticalWithCross;
 				else
-					return MountingSystemType.Unknown;
+					return MountingSystemType.Undefined;
 			}
 		}
 		#endregion Properties
@@ -79,16 +79,16 @@ namespace Torvolio.PlugIns.SolarPlants
 
 			switch (SystemType)
 			{
-				case MountingSystemType.StandardHorizontalMounted:
+				case MountingSystemType.Horizontal:
 					HorizontalMounted();
 					break;
-				case MountingSystemType.StandardVerticalMounted:
+				case MountingSystemType.Vertical:
 					StandardVerticalMounted(0.5, mountingData.MaxAnchorDistanceVert);
 					break;
-				case MountingSystemType.CrossRailsHorizontalMounted:
+				case MountingSystemType.HorizontalWithCross:
 					TwoLayerHorizontalMounted();
 					break;
-				case MountingSystemType.CrossRailsVerticalMounted:
+				case MountingSystemType.VerticalWithCross:
 					TwoLayerVerticalMounted();
 					break;
 				default:
@@ -105,16 +105,16 @@ namespace Torvolio.PlugIns.SolarPlants
 
 			switch (SystemType)
 			{
-				case MountingSystemType.StandardHorizontalMounted:
+				case MountingSystemType.Horizontal:
 				// With crossed vertical layers the upper horizontal rails carry the modules, so
 				// clamps follow the horizontal profile axes, as in the single horizontal case.
-				case MountingSystemType.CrossRailsVerticalMounted:
+				case MountingSystemType.VerticalWithCross:
 					ComputeModuleClampsHori(bottomProfileY, mountingResult.ProfileAxesH);
 					break;
-				case MountingSystemType.StandardVerticalMounted:
+				case MountingSystemType.Vertical:
 				// With crossed horizontal layers the upper vertical rails carry the modules, so
 				// clamps follow the vertical rails, as in the single vertical case.
-				case MountingSystemType.CrossRailsHorizontalMounted:
+				case MountingSystemType.HorizontalWithCross:
 					ComputeModuleClampsVert(bottomProfileY);
 					break;
 				default:

@@ -386,7 +386,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             if (updateDialogData)
                 result = UpdateDialogDataResult.DataValidated;
             else
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.UpdateDialog;
 
             this.updatingDialogData = false;
 

@@ -571,7 +571,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                     {
                         // Each polygon of the contour becomes its own heat area with normal mesh
                         // density.
-                        defaultElement.CreateHeatArea(poly, material, false, eMeshDensity.middle, false);
+                        defaultElement.CreateHeatArea(poly, material, false, eMeshDensity.Normal, false);
                     }
                 }
             }

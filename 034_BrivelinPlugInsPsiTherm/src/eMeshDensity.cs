@@ -95,7 +95,7 @@ namespace Brivelin.PlugIns.PsiTherm
     Mw1_Normal,
     Mw2_FeinNormal,
     Mw3_Fein,
-    normal,
+    Normal,
     Normal_1,
     qoh,
     Refined,

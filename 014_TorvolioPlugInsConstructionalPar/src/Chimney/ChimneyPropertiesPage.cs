@@ -308,7 +308,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
                 chkWithSymbol.Checked = props.UseSymbol;
 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.UpdateDialog;
             }
 
             UpdateUI();

@@ -104,8 +104,8 @@ namespace Torvolio.PlugIns.Terrain.Excavation
         // not convert values.
         double volume = 0;
         double area = 0;
-        Unit areaUnit = GlobalConfig.Units[(int)UnitType.Area];
-        Unit volumeUnit = GlobalConfig.Units[(int)UnitType.Volume];
+        Unit areaUnit = GlobalConfig.Units[(int)UnitType.eUTSize2];
+        Unit volumeUnit = GlobalConfig.Units[(int)UnitType.eUTSize3];
         List<VolumeGridItem> items = new List<VolumeGridItem>();
         items.Add(new VolumeGridItem(Resources.Strings.strGridBuildingExcavation, 0.0, 0.0, String.Empty, String.Empty));
         foreach (ExcavationItem excavation in excavations)

@@ -112,12 +112,12 @@ namespace Foundation
             string str = roomName + " (" + buildingName + " / " + storyName + ")";
             AppendElementInfo(ResourceHelper.GetString("strIdentifier"), str);
 
-            string strOutline = CreateUnitFromValue(length, UnitType.Length, AddUnit);
+            string strOutline = CreateUnitFromValue(length, UnitType.WORLD_UNIT_LENGTH, AddUnit);
             AppendElementInfo(ResourceHelper.GetString("strOutline"), strOutline);
             
             AppendAreaAndVolumeInfo(2);
 
-            AppendElementInfo(Torvolio.PlugIns.QuantitySurvey.Resources.Strings.strCeilingArea, CreateUnitFromValue(roomArea, UnitType.Area, AddUnit));
+            AppendElementInfo(Torvolio.PlugIns.QuantitySurvey.Resources.Strings.strCeilingArea, CreateUnitFromValue(roomArea, UnitType.WORLD_UNIT_AREA, AddUnit));
             AppendElementInfo(bRoom.Floor.ItemDescription, string.Empty);
             AppendAreaAndVolumeInfo(1);
             // Cleared on every call so a reused node does not carry layer and wall rows from the
@@ -135,18 +135,18 @@ namespace Foundation
 				AnyBaseInformation detailInfo = new AnyBaseInformation( );
 				string layerInfo = layerName + " / " + material.Name;
 				layerInfo = layerInfo + " (" + ResourceHelper.GetString("strThickness") + " = ";
-				layerInfo += CreateUnitFromValue(th, UnitType.Length, AddUnit);
+				layerInfo += CreateUnitFromValue(th, UnitType.WORLD_UNIT_LENGTH, AddUnit);
 				layerInfo += " / ";
 				layerInfo = layerInfo + ResourceHelper.GetString("strVolume") + " = ";
-				layerInfo = layerInfo + CreateUnitFromValue(volume, UnitType.Volume, AddUnit) + ")";
+				layerInfo = layerInfo + CreateUnitFromValue(volume, UnitType.WORLD_UNIT_VOLUME, AddUnit) + ")";
 				AppendElementInfo("", layerInfo);
                 // Each floor layer adds five columns in this order: tag, layer name, material,
                 // thickness, volume.
                 detailInfo.FeatureList.Add("Floor");
                 detailInfo.FeatureList.Add(layerName);
                 detailInfo.FeatureList.Add(material.Name);
-                detailInfo.FeatureList.Add(CreateUnitFromValue(th, UnitType.Length, AddUnit));
-                detailInfo.FeatureList.Add(CreateUnitFromValue(volume, UnitType.Volume, AddUnit));
+                detailInfo.FeatureList.Add(CreateUnitFromValue(th, UnitType.WORLD_UNIT_LENGTH, AddUnit));
+                detailInfo.FeatureList.Add(CreateUnitFromValue(volume, UnitType.WORLD_UNIT_VOLUME, AddUnit));
                 exitDescription.FeatureList.AddRange(detailInfo.FeatureList);
             }
             BaseObjectCollList walls = bRoom.GetWalls();
@@ -177,25 +177,25 @@ namespace Foundation
 				    string sName = string.Format(ResourceHelper.GetString("strWall"), index);
 				    var detailInfo = new AnyBaseInformation();
 				    detailInfo.FeatureList.Add(sName);
-				    detailInfo.FeatureList.Add(CreateUnitFromValue(length, UnitType.Length, AddUnit));
+				    detailInfo.FeatureList.Add(CreateUnitFromValue(length, UnitType.WORLD_UNIT_LENGTH, AddUnit));
                     //Wall Height
 				    Poly3Ex plane = var.GetWallSegmentFacePoly(seg, true, false);
 				    // The sentinel values keep Min and Max from throwing on an empty point list.
 				    double minZ = plane[0].Points.Cast<Vector3>().Select(k => k.z).Concat(new[] {double.MaxValue}).Min();
 				    // Despite the name, this holds the face height, the top z minus the bottom z.
 				    double maxZ = plane[0].Points.Cast<Vector3>().Select(k => k.z).Concat(new[] {double.MinValue}).Max() - minZ;
-				    detailInfo.FeatureList.Add(CreateUnitFromValue(maxZ, UnitType.Length, AddUnit));
+				    detailInfo.FeatureList.Add(CreateUnitFromValue(maxZ, UnitType.WORLD_UNIT_LENGTH, AddUnit));
 
                     // Area
                     double area = seg.GetArea(true, true);
-                    detailInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.Area, AddUnit));
+                    detailInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.WORLD_UNIT_AREA, AddUnit));
 
 				    string str3 = sName + ": ";
 					str3 = str3 + ResourceHelper.GetString("strLength") + " ";
-					str3 += CreateUnitFromValue(length, UnitType.Length, AddUnit);
+					str3 += CreateUnitFromValue(length, UnitType.WORLD_UNIT_LENGTH, AddUnit);
 					str3 += " / ";
 					str3 = str3 + ResourceHelper.GetString("strArea") + " ";
-					str3 += CreateUnitFromValue(area, UnitType.Area, AddUnit);
+					str3 += CreateUnitFromValue(area, UnitType.WORLD_UNIT_AREA, AddUnit);
 					AppendElementInfo("", str3);
                     // Each wall segment adds four columns: name, length, height, area.
                     exitDescription.FeatureList.AddRange(detailInfo.FeatureList);
@@ -205,7 +205,7 @@ namespace Foundation
 			if (roomWallArea > 0)
 			{
 				string description = ResourceHelper.GetString("strTotalArea") + " ";
-				description += CreateUnitFromValue(roomWallArea, UnitType.Area, AddUnit);
+				description += CreateUnitFromValue(roomWallArea, UnitType.WORLD_UNIT_AREA, AddUnit);
 				AppendElementInfo("", description);
 			}
         }
@@ -220,10 +220,10 @@ namespace Foundation
             anyInfo.FeatureList.Add(this.Type.Name);
             string str4 = roomName + " (" + buildingName + " / " + storyName + ")";
             anyInfo.FeatureList.Add(str4);
-            anyInfo.FeatureList.Add(CreateUnitFromValue(height, UnitType.Length, AddUnit));
-            anyInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.Area, AddUnit));
-            anyInfo.FeatureList.Add(CreateUnitFromValue(roomArea, UnitType.Area, AddUnit));
-            anyInfo.FeatureList.Add(CreateUnitFromValue(volume, UnitType.Volume, AddUnit));
+            anyInfo.FeatureList.Add(CreateUnitFromValue(height, UnitType.WORLD_UNIT_LENGTH, AddUnit));
+            anyInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.WORLD_UNIT_AREA, AddUnit));
+            anyInfo.FeatureList.Add(CreateUnitFromValue(roomArea, UnitType.WORLD_UNIT_AREA, AddUnit));
+            anyInfo.FeatureList.Add(CreateUnitFromValue(volume, UnitType.WORLD_UNIT_VOLUME, AddUnit));
             anyInfo.FeatureList.AddRange(exitDescription.FeatureList);
             detInfList.Add(anyInfo);
 		}

@@ -48,13 +48,13 @@ namespace Foundation
             AppendElementInfo(ResourceHelper.GetString("strIdentifier"), this.name);
 
             AppendElementInfo(ResourceHelper.GetString("strStoryHeight"), 
-                CreateUnitFromValue(this.height, UnitType.Length, base.AddUnit));
+                CreateUnitFromValue(this.height, UnitType.WORLD_UNIT_LENGTH, base.AddUnit));
             
             AppendElementInfo(ResourceHelper.GetString("strArea"), 
-                CreateUnitFromValue(this.area, UnitType.Area, base.AddUnit));
+                CreateUnitFromValue(this.area, UnitType.WORLD_UNIT_AREA, base.AddUnit));
 
             AppendElementInfo(ResourceHelper.GetString("strVolume"), 
-                CreateUnitFromValue(this.volume, UnitType.Volume, base.AddUnit));
+                CreateUnitFromValue(this.volume, UnitType.WORLD_UNIT_VOLUME, base.AddUnit));
         }
 
         /// <summary>
@@ -66,9 +66,9 @@ namespace Foundation
             AnyBaseInformation item = new AnyBaseInformation();
             item.FeatureList.Add(base.Type.Name);
             item.FeatureList.Add(this.name);
-            item.FeatureList.Add(CreateUnitFromValue(this.height, UnitType.Length, base.AddUnit));
-            item.FeatureList.Add(CreateUnitFromValue(this.area, UnitType.Area, base.AddUnit));
-            item.FeatureList.Add(CreateUnitFromValue(this.volume, UnitType.Volume, base.AddUnit));
+            item.FeatureList.Add(CreateUnitFromValue(this.height, UnitType.WORLD_UNIT_LENGTH, base.AddUnit));
+            item.FeatureList.Add(CreateUnitFromValue(this.area, UnitType.WORLD_UNIT_AREA, base.AddUnit));
+            item.FeatureList.Add(CreateUnitFromValue(this.volume, UnitType.WORLD_UNIT_VOLUME, base.AddUnit));
             
             detInfList.Add(item);
         }

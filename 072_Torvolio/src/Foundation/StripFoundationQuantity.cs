@@ -112,7 +112,7 @@ namespace Foundation
 			var description2 = " " +
 				Torvolio.PlugIns.QuantitySurvey.QuantitySurvey.ElementGuidList.Find(k => k.Guid == foundation.ObjectGuid)?.Index;
 			ElementTitle = name + description2 + description;
-			AppendElementInfo("", ResourceHelper.GetString("strAxisLength") + " " + CreateUnitFromValue(foundation.Length, UnitType.Length, AddUnit));
+			AppendElementInfo("", ResourceHelper.GetString("strAxisLength") + " " + CreateUnitFromValue(foundation.Length, UnitType.utLength, AddUnit));
 
 			// Seitenflächen
 			double sides = 0.0;
@@ -184,7 +184,7 @@ namespace Foundation
 
 						string s = wallSide.Location == WallFaceLocation.Right ? ResourceHelper.GetString("strSideRight")
 							: ResourceHelper.GetString("strSideLeft");
-						AppendElementInfo("", s + " " + CreateUnitFromValue(wallSideWidth, UnitType.Length, AddUnit));
+						AppendElementInfo("", s + " " + CreateUnitFromValue(wallSideWidth, UnitType.utLength, AddUnit));
 						// Openings are summed over all window and window-construction children of
 						// the whole foundation, not per side. So every inner side subtracts the
 						// same total.
@@ -194,8 +194,8 @@ namespace Foundation
 																		 select child.Height * child.Width).Sum();
 						if (isOuter)
 						{
-							AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(wallSideArea, UnitType.Area, AddUnit));
-							AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(height, UnitType.Length, AddUnit));
+							AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(wallSideArea, UnitType.utAreaOrDimension, AddUnit));
+							AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(height, UnitType.utLength, AddUnit));
 						}
 						else
 						{
@@ -207,14 +207,14 @@ namespace Foundation
 							if (tempArea <= 0.0)
 							{
 								tempArea = wallSideWidth * height - openings;
-								AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(wallSideArea, UnitType.Area, AddUnit));
-								AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(height, UnitType.Length, AddUnit));
+								AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(wallSideArea, UnitType.utAreaOrDimension, AddUnit));
+								AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(height, UnitType.utLength, AddUnit));
 								wallSideArea += tempArea;
 							}
 							else
 							{
-								AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(wallSideArea, UnitType.Area, AddUnit));
-								AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(wallSideHeight, UnitType.Length, AddUnit));
+								AppendElementInfo("", "    " + Strings.strArea + " " + CreateUnitFromValue(wallSideArea, UnitType.utAreaOrDimension, AddUnit));
+								AppendElementInfo("", "    " + ResourceHelper.GetString("strHeight") + " " + CreateUnitFromValue(wallSideHeight, UnitType.utLength, AddUnit));
 							}
 						}
 						// Inner sides in the fallback case count both the face areas and the
@@ -224,11 +224,11 @@ namespace Foundation
 				}
 			}
 
-			AppendElementInfo(AreaExpression, CreateUnitFromValue(sides, UnitType.Area, AddUnit));
+			AppendElementInfo(AreaExpression, CreateUnitFromValue(sides, UnitType.utAreaOrDimension, AddUnit));
 			// The layered sum is reported only when it exceeds the element's own volume. Otherwise
 			// the inherited volume field is shown.
 			double foundationVolume55 = CalculateLayeredVolume(foundation);
-			AppendElementInfo(ResourceHelper.GetString("strVolume"), CreateUnitFromValue(foundationVolume55 > foundation.GetVolume() ? foundationVolume55 : volume, UnitType.Volume, AddUnit));
+			AppendElementInfo(ResourceHelper.GetString("strVolume"), CreateUnitFromValue(foundationVolume55 > foundation.GetVolume() ? foundationVolume55 : volume, UnitType.utVolume, AddUnit));
 			AppendLayerInfo(foundation);
 		}
 
@@ -242,11 +242,11 @@ namespace Foundation
 			baseInformation.FeatureList.Add(base.Type.Name);
 			baseInformation.FeatureList.Add(ElementTitle);
 			baseInformation.FeatureList.Add(TypeLabel);
-			baseInformation.FeatureList.Add(CreateUnitFromValue(length, UnitType.Length, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(height, UnitType.Length, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(depth, UnitType.Length, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(area, UnitType.Area, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(volume, UnitType.Volume, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(length, UnitType.utLength, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(height, UnitType.utLength, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(depth, UnitType.utLength, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(area, UnitType.utAreaOrDimension, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(volume, UnitType.utVolume, AddUnit));
 			baseInformation.FeatureList.AddRange(LayerInfo.FeatureList);
 			detInfList.Add(baseInformation);
 		}
@@ -307,19 +307,19 @@ namespace Foundation
 				}
 				string label = layer.Name + " / ";
 				label += mat.Name;
-				label = label + " (" + ResourceHelper.GetString("strThickness") + " = " + CreateUnitFromValue(width, UnitType.Length, AddUnit);
+				label = label + " (" + ResourceHelper.GetString("strThickness") + " = " + CreateUnitFromValue(width, UnitType.utLength, AddUnit);
 				label += " / ";
-				label = label + ResourceHelper.GetString("strVolume") + " = " + CreateUnitFromValue(vol, UnitType.Volume, AddUnit);
+				label = label + ResourceHelper.GetString("strVolume") + " = " + CreateUnitFromValue(vol, UnitType.utVolume, AddUnit);
 				label += ")";
 				AppendElementInfo("", label);
 				foundationLayerInfo.FeatureList.Add("stripFoundationLayer");
 				foundationLayerInfo.FeatureList.Add(layer.Name);
 				foundationLayerInfo.FeatureList.Add(mat.Name);
-				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(length, UnitType.Length, AddUnit));
-				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(height, UnitType.Length, AddUnit));
-				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(width, UnitType.Length, AddUnit));
-				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.Area, AddUnit));
-				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(vol, UnitType.Volume, AddUnit));
+				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(length, UnitType.utLength, AddUnit));
+				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(height, UnitType.utLength, AddUnit));
+				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(width, UnitType.utLength, AddUnit));
+				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(area, UnitType.utAreaOrDimension, AddUnit));
+				foundationLayerInfo.FeatureList.Add(CreateUnitFromValue(vol, UnitType.utVolume, AddUnit));
 				LayerInfo.FeatureList.AddRange(foundationLayerInfo.FeatureList);
 			}
 		}

@@ -74,9 +74,9 @@ namespace Foundation
 
 			AppendElementInfo(ResourceHelper.GetString("strIdentifier"), name);
 			AppendElementInfo(ResourceHelper.GetString("strSupportType"), supportType);
-			AppendElementInfo(ResourceHelper.GetString("strWidth"), CreateUnitFromValue(width, UnitType.Length, AddUnit));
-			AppendElementInfo(ResourceHelper.GetString("strDepth"), CreateUnitFromValue(depth, UnitType.Length, AddUnit));
-			AppendElementInfo(ResourceHelper.GetString("strHeight"), CreateUnitFromValue(height, UnitType.Length, AddUnit));
+			AppendElementInfo(ResourceHelper.GetString("strWidth"), CreateUnitFromValue(width, UnitType.utLength, AddUnit));
+			AppendElementInfo(ResourceHelper.GetString("strDepth"), CreateUnitFromValue(depth, UnitType.utLength, AddUnit));
+			AppendElementInfo(ResourceHelper.GetString("strHeight"), CreateUnitFromValue(height, UnitType.utLength, AddUnit));
 
 			var areaResult = support.GetAreaResult(BaseSupport.SupportAreaType.ContactArea);
 			// Area is reset so a missing area result reports 0 rather than an earlier value.
@@ -107,10 +107,10 @@ namespace Foundation
 			crosssectionArea = volume / height;
 			// The raw number is passed as text with a unit type, unlike the other lines, which go
 			// through CreateUnitFromValue.
-			AppendElementInfo(ResourceHelper.GetString("strCrossSectArea"), crosssectionArea.ToString(), UnitType.Area);
-			AppendElementInfo(ResourceHelper.GetString("strVolume"), CreateUnitFromValue(volume, UnitType.Volume, AddUnit));
-			AppendElementInfo(ResourceHelper.GetString("strOutline"), CreateUnitFromValue(length, UnitType.Length, AddUnit));
-			AppendElementInfo(ResourceHelper.GetString("strLateralArea"), CreateUnitFromValue(area, UnitType.Area, AddUnit));
+			AppendElementInfo(ResourceHelper.GetString("strCrossSectArea"), crosssectionArea.ToString(), UnitType.utAreaOrDimension);
+			AppendElementInfo(ResourceHelper.GetString("strVolume"), CreateUnitFromValue(volume, UnitType.utVolume, AddUnit));
+			AppendElementInfo(ResourceHelper.GetString("strOutline"), CreateUnitFromValue(length, UnitType.utLength, AddUnit));
+			AppendElementInfo(ResourceHelper.GetString("strLateralArea"), CreateUnitFromValue(area, UnitType.utAreaOrDimension, AddUnit));
 		}
 
 		/// <summary>
@@ -123,11 +123,11 @@ namespace Foundation
 			baseInformation.FeatureList.Add(base.Type.Name);
 			baseInformation.FeatureList.Add(name);
 			baseInformation.FeatureList.Add(supportType);
-			baseInformation.FeatureList.Add(CreateUnitFromValue(width, UnitType.Length, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(depth, UnitType.Length, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(height, UnitType.Length, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(area, UnitType.Area, AddUnit));
-			baseInformation.FeatureList.Add(CreateUnitFromValue(volume, UnitType.Volume, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(width, UnitType.utLength, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(depth, UnitType.utLength, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(height, UnitType.utLength, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(area, UnitType.utAreaOrDimension, AddUnit));
+			baseInformation.FeatureList.Add(CreateUnitFromValue(volume, UnitType.utVolume, AddUnit));
 			detInfList.Add(baseInformation);
 		}
 	}

@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
         default:
         case TypeNameCase.Singular: return Strings.strGenericFlatRoofSingular;
         case TypeNameCase.Plural: return Strings.strGenericFlatRoofPlural;
-        case TypeNameCase.Genitive: return Strings.strGenericFlatRoofGenitive;
+        case TypeNameCase.Dative: return Strings.strGenericFlatRoofGenitive;
       }
     }
     /// <summary>

@@ -1066,6 +1066,8 @@ namespace Torvolio.PrilaZo
                             break;
                         case UnitType.Length:
                         case UnitType.Metric:
+                        case UnitType.WORLD_UNIT_LENGTH:
+                        case UnitType.utLength:
                             desc = new UnitDescription(0, "Meter", "m", 1d, 3);
                             break;
                         case UnitType.Percentage:
@@ -1096,9 +1098,15 @@ namespace Torvolio.PrilaZo
                         case UnitType.Area:
                         case UnitType.Surface:
                         case UnitType.RoomArea:
+                        case UnitType.WORLD_UNIT_AREA:
+                        case UnitType.utAreaOrDimension:
+                        case UnitType.eUTSize2:
                             desc = new UnitDescription(0, "SquareMeter", "m²", 1d, 2);
                             break;
                         case UnitType.Volume:
+                        case UnitType.WORLD_UNIT_VOLUME:
+                        case UnitType.utVolume:
+                        case UnitType.eUTSize3:
                             desc = new UnitDescription(0, "CubicMeter", "m³", 1d, 2);
                             break;
                         case UnitType.Power:

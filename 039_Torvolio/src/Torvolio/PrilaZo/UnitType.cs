@@ -4,7 +4,8 @@ namespace Torvolio.PrilaZo {
 	/// without gaps: <see cref="GlobalConfig.Units"/> is indexed by them. The callers read
 	/// Units[1] as lengths, [2] as angles, [10] as areas, [11] as volumes, [14] as currency and
 	/// [15] as energy (kWh); the kinds between follow the order of the units' default descriptions.
-	/// None, Metric, Surface and RoomArea are the names the quantities plug-ins use.
+	/// None, Metric, Surface, RoomArea and the names from WORLD_UNIT_LENGTH on are the names the quantities
+	/// and terrain plug-ins use.
 	/// </summary>
 	public enum UnitType {
 		Common = 0,
@@ -27,6 +28,16 @@ namespace Torvolio.PrilaZo {
 		None = 17,
 		Metric = 18,
 		Surface = 19,
-		RoomArea = 20
+		RoomArea = 20,
+		// the names of the quantity survey's room, story and foundation nodes (072)
+		WORLD_UNIT_LENGTH = 21,
+		WORLD_UNIT_AREA = 22,
+		WORLD_UNIT_VOLUME = 23,
+		utLength = 24,
+		utAreaOrDimension = 25,
+		utVolume = 26,
+		// the names of the terrain's excavation volumes page (050)
+		eUTSize2 = 27,
+		eUTSize3 = 28
 	}
 }

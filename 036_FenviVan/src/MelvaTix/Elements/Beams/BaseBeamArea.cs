@@ -41,7 +41,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
     /// <summary>
     /// How an area is inserted: insert_divide and insert_equal are the sub types of its divide
     /// properties (variable or equal spacing); roof_auto_placed is the manual-status flag of an
-    /// area placed by the automatic roof structure (ComponentManuelFlags.roofAutoPlaced).
+    /// area placed by the automatic roof structure (ComponentManuelFlags.roofAutoPlaced):
+    /// 036_FenviVan/src/MelvaTix/IxreTia/RoofStructureAutomatic.cs ORs it into the divide properties' ManuelStatus
+    /// (aBeamPlaceSettings, hallPurlinPlaceSettings) and tests those areas with IsManuel(ComponentManuelFlags.roofAutoPlaced).
     /// </summary>
     public enum InsertFlags
     {

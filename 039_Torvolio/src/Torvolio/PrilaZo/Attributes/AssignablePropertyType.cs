@@ -119,6 +119,9 @@ namespace Torvolio.PrilaZo.Attributes
         VisibleInOwningDocument,
         Visualization,
         Workflow,
-        edit
+        edit,
+        // the same attribute: 060_Torvolio/src/Torvolio/CaltaRa/Elements/BaseGridColumnElement.cs gives its Props
+        // Object1 where its twin 060_Torvolio/src/Brivelin/CyAEC/Elements/BaseGridColumnElement.cs gives VisibleInOwningDocument
+        Object1 = VisibleInOwningDocument
     }
 }

@@ -21,12 +21,16 @@ namespace Torvolio.PrilaZo.Win32
 		{
 			Desktop = 0x00,
 			Personal = 0x05,
-			Documents = 0x05,
-			MyDocuments = 0x05,
+			// the same folder: 053_Torvolio/src/Torvolio/PlugIns/Converter/ObjectConvertPage.cs starts its file dialog in
+			// Documents where its twin 041_Torvolio/src/Brivelin/PlugIns/Converter/ObjectConvertPage.cs starts it in Personal
+			Documents = Personal,
+			// 039_Torvolio/src/Torvolio/PrilaZo/IO/FileSystemFolder.cs gives MyDocuments the path of SpecialFolder.Personal
+			MyDocuments = Personal,
 			Favorites = 0x06,
 			Recent = 0x08,
 			Drives = 0x11,
-			MyComputer = 0x11,
+			// 063_Torvolio/src/Torvolio/CyGUI/CyFileDialog.cs: ListBarMyComputer_Click opens Drives
+			MyComputer = Drives,
 			MyNetworkPlaces = 0x12,
 			Fonts = 0x14,
 			Templates = 0x15,

@@ -206,7 +206,7 @@ namespace Torvolio.CaltaRa.Elements {
             base.OnApplyingData(eventArgs);
         }
 
-        [AssignableProperty(typeof(ResourceHelper), "strCommonProps", AssignablePropertyType.Object)]
+        [AssignableProperty(typeof(ResourceHelper), "strCommonProps", AssignablePropertyType.Object1)]
         public override BaseGridArrayElementProperties Props => base.Props;
 
         public GridColumnBase Column => fieldArray as GridColumnBase;

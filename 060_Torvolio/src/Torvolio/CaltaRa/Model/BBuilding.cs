@@ -169,15 +169,15 @@ namespace Torvolio.CaltaRa.Model
         {
             switch (nameCase)
             {
-            case Torvolio.CyGUI.Base.TypeNameCase.Singular:
+            case Torvolio.CyGUI.Base.TypeNameCase.SINGULAR:
                 {
                     return ResourceHelper.GetString("strBuildingSingular");
                 }
-            case Torvolio.CyGUI.Base.TypeNameCase.Plural:
+            case Torvolio.CyGUI.Base.TypeNameCase.PLURAL:
                 {
                     return ResourceHelper.GetString("strBuildingPlural");
                 }
-            case Torvolio.CyGUI.Base.TypeNameCase.Genitive:
+            case Torvolio.CyGUI.Base.TypeNameCase.GENITIVE:
                 {
                     return ResourceHelper.GetString("strBuildingGenitive");
                 }

@@ -29,7 +29,14 @@ namespace Torvolio.CaltaRa.Model
 			/// </summary>
 			TypeA = 0, // effective region
 			TypeB = 1, // gross region
-			TypeC = 2  // net region
+			TypeC = 2, // net region
+			// the room book's boundaries a, b and c: 021_Torvolio/src/Torvolio/PlugIns/Quantities/Export/StoryInfo.cs sums
+			// Enclosed, Shown and Unbounded rooms as SumA, SumB and SumC where its twin
+			// 021_Torvolio/src/Brivelin/PlugIns/Quantities/Export/StoryInfo.cs sums boundary A, B and C, and
+			// RoomAreaPropertiesPage.cs casts the index of "strRoomBoundaryTypeA", B and C (0, 1, 2) to BoundaryType
+			Enclosed = TypeA,
+			Shown = TypeB,
+			Unbounded = TypeC
 		};
 		
 		private double _contributionFactor;

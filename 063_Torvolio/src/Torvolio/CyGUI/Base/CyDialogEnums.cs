@@ -116,7 +116,18 @@ namespace Torvolio.CyGUI.Base
 		AllSmallerCase,
 		FirstUpperCase,
 		Default,
-		Lower
+		Lower,
+		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/Wiring/BaseWire.cs answers SINGULAR, PLURAL and GENITIVE with the strings
+		// for which its twin 060_Torvolio/src/Brivelin/CyAEC/Elements/Wiring/BaseWire.cs answers Singular, Plural and Genitive
+		SINGULAR = Singular,
+		PLURAL = Plural,
+		GENITIVE = Genitive,
+		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/BaseSolarPlant.cs names its undo entry with CaseSensitiveSingular where its
+		// twin 060_Torvolio/src/Brivelin/CyAEC/Elements/BaseSolarPlant.cs names it with Singular
+		CaseSensitiveSingular = Singular,
+		// 028_TorvolioPlugInsSolarPlants/src/Flat/GenericFlatOpposed/GenericFlatOpposedElement.cs answers Dative with the genitive
+		// string where its twin 058_Torvolio/src/Torvolio/PlugIns/SolarPlants/Flat/GenericFlatOpposed/GenericFlatOpposedElement.cs answers Genitive
+		Dative = Genitive
 	}
 
 	/// <summary>
@@ -145,5 +156,8 @@ namespace Torvolio.CyGUI.Base
 		InvalidData,
 		NoError_DialogUpdated,
 		NotHandled,
+		// 060_Torvolio/src/Brivelin/CyAEC/Elements/Wiring/WirePropertiesPage.cs answers UpdateDialog where its twin
+		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/Wiring/WirePropertiesPage.cs answers DialogUpdated, after filling the controls
+		UpdateDialog = DialogUpdated,
 	}
 }

@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 double sum = 0;
                 foreach (RoomInfo roomInfo in this.roomListDin277)
                 {
-                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.TypeA)
+                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.Enclosed)
                     {
                         sum += roomInfo.AreaDin277;
                     }
@@ -139,7 +139,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 double sum = 0;
                 foreach (RoomInfo roomInfo in this.roomListDin277)
                 {
-                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.TypeB)
+                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.Shown)
                     {
                         sum += roomInfo.AreaDin277;
                     }
@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 double sum = 0;
                 foreach (RoomInfo roomInfo in this.roomListDin277)
                 {
-                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.TypeC)
+                    if (roomInfo.Bounds == RoomAreaProperties.BoundaryType.Unbounded)
                     {
                         sum += roomInfo.AreaDin277;
                     }

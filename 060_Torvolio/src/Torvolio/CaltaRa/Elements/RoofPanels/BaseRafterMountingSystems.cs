@@ -28,7 +28,15 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
             CrossRailsVerticalMounted,
             AnchorsOnlyHorizontal,
             AnchorsOnlyVertical,
-            Unknown
+            Unknown,
+            // the kinds of the solar plants' rafter mounting (028_TorvolioPlugInsSolarPlants/src/RafterMountingSystems.cs)
+            HorizontalWithCross,
+            VerticalWithCross,
+            Undefined,
+            // its twin 058_Torvolio/src/Torvolio/PlugIns/SolarPlants/RafterMountingSystems.cs returns and switches on
+            // StandardHorizontalMounted and StandardVerticalMounted where it has Horizontal and Vertical
+            Horizontal = StandardHorizontalMounted,
+            Vertical = StandardVerticalMounted
         }
 
         //---------------------------------------------------------------------------

@@ -329,9 +329,9 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Singular: return ResourceHelper.GetString("strWireSingular");
-				case TypeNameCase.Plural: return ResourceHelper.GetString("strWirePlural");
-				case TypeNameCase.Genitive: return ResourceHelper.GetString("strWireGenitive");
+				case TypeNameCase.SINGULAR: return ResourceHelper.GetString("strWireSingular");
+				case TypeNameCase.PLURAL: return ResourceHelper.GetString("strWirePlural");
+				case TypeNameCase.GENITIVE: return ResourceHelper.GetString("strWireGenitive");
 				default: return base.GetTypeName(nameCase);
 			}
 		}
