@@ -1221,7 +1221,7 @@ namespace Torvolio.CyCore
 				catch (System.SystemException exception)
 				{
 					Logging.Log(this, A.PP.L(11118),
-							exception.Message, LoggingType.Error);
+							exception.Message, LoggingType.ErrorMessage);
 				}
 				finally
 				{
@@ -1420,7 +1420,7 @@ namespace Torvolio.CyCore
 				catch (System.Exception exception)
 				{
 					Logging.Log(this, A.PP.L(11883),
-							exception.Message, LoggingType.Error);
+							exception.Message, LoggingType.ErrorMessage);
 				}
 			}
 
@@ -1479,7 +1479,7 @@ namespace Torvolio.CyCore
 				catch (System.Exception exception)
 				{
 					Logging.Log(this, A.PP.L(11916),
-							exception.Message, LoggingType.Error);
+							exception.Message, LoggingType.ErrorMessage);
 				}
 			}
 
@@ -1733,7 +1733,7 @@ namespace Torvolio.CyCore
 			{
 				if (this is ViewManTopView)
 					Logging.Log(this, A.PP.L(11173), A.PP.L(11208),
-						LoggingType.Warning);
+						LoggingType.WarningMessage);
 				return;
 			}
 
@@ -1817,7 +1817,7 @@ namespace Torvolio.CyCore
 			{
 				// Failures while building the shape are logged and the segment is left out;
 				// nothing is thrown to the caller.
-				Logging.Log(this, ex.StackTrace, LoggingType.Error);
+				Logging.Log(this, ex.StackTrace, LoggingType.ErrorMessage);
 			}
 		} // InsertLineSegmentIntern
 
@@ -1846,7 +1846,7 @@ namespace Torvolio.CyCore
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, ex.StackTrace, LoggingType.Error);
+				Logging.Log(this, ex.StackTrace, LoggingType.ErrorMessage);
 			}
 		} // InsertLineSegmentIntern
 		
@@ -1885,7 +1885,7 @@ namespace Torvolio.CyCore
 			if (point1.NearEqual(point2))
 			{
 				Logging.Log(this, A.PP.L(11173), A.PP.L(11208),
-					LoggingType.Warning);
+					LoggingType.WarningMessage);
 				return;
 			}
 
@@ -1920,7 +1920,7 @@ namespace Torvolio.CyCore
 			{
 				if (this is ViewManTopView)
 					Logging.Log(this, A.PP.L(11173), A.PP.L(11208),
-						LoggingType.Warning);
+						LoggingType.WarningMessage);
 				return;
 			}
 
@@ -1957,7 +1957,7 @@ namespace Torvolio.CyCore
 			{
 				if (this is ViewManTopView)
 					Logging.Log(this, A.PP.L(11311), A.PP.L(11208),
-						LoggingType.Warning);
+						LoggingType.WarningMessage);
 				return;
 			}
 
@@ -2272,7 +2272,7 @@ namespace Torvolio.CyCore
 				// abort on repeated points
 				if (poly2.Points.Count > 0 && CyMath.Vector2.NearEqual(poly2.Points[poly2.Points.Count - 1], pt))
 				{
-					Logging.Log(this, A.PP.L(11358), A.PP.L(11381), LoggingType.Warning);
+					Logging.Log(this, A.PP.L(11358), A.PP.L(11381), LoggingType.WarningMessage);
 					return;
 				}
 				poly2.Points.Add(pt);
@@ -2323,7 +2323,7 @@ namespace Torvolio.CyCore
 				(poly.ContourCount > 0 && poly.Contours[0].PointCount == 0))
 			{
 				Logging.Log(this, A.PP.L(11511),
-					A.PP.L(11538), LoggingType.Warning);
+					A.PP.L(11538), LoggingType.WarningMessage);
 				return;
 			}
 

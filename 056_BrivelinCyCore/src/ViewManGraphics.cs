@@ -344,7 +344,7 @@ namespace Torvolio.CyCore
               }
               catch (System.Exception x1)
               {
-                Logging.Log(this, "Convert to BaseObject ", x1, LoggingType.Warning);
+                Logging.Log(this, "Convert to BaseObject ", x1, LoggingType.Exclamation);
               }
             }
             #endregion

@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 }
                 catch (Exception ex)
                 {
-                    Logging.Log(this, "TransferPoint", ex, LoggingType.Error);
+                    Logging.Log(this, "TransferPoint", ex, LoggingType.ltError);
                 }
             }
             else

@@ -372,7 +372,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             catch (Exception x)
             {
                 // Errors from loading a symbol are only logged, and the dialog stays open.
-                Logging.Log(this, "btnLoadSymbol_Click", x, LoggingType.Debug);
+                Logging.Log(this, "btnLoadSymbol_Click", x, LoggingType.Debugging);
             }
         }
 

@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       // can still place elements.
       if (list.Count == 0)
       {
-        Logging.Log(this, "FoundationToolRectangle", "No base properties registered!", LoggingType.Warning);
+        Logging.Log(this, "FoundationToolRectangle", "No base properties registered!", LoggingType.WARNING);
         list.Add(new BaseFoundationProperties(type, true));
         list.Add(new BaseLayoutProperties(typeof(BaseFoundation), 0, true));
       }

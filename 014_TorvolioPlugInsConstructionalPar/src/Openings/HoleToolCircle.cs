@@ -64,7 +64,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			baseProps = Application.BaseProps.FindBasePropertiesList(typeof(BaseHole), (int)holeType);
 			if (baseProps.Count == 0)
 			{
-				Logging.Log(this, "HoleToolCircle", "No base properties registered!", LoggingType.Error);
+				Logging.Log(this, "HoleToolCircle", "No base properties registered!", LoggingType.ErrorDebug);
 				// A fallback set is added so the tool still works without registered properties;
 				// it is always of ceiling type, whatever holeType is.
 				baseProps.Add(new BaseHoleProperties(HoleType.Ceiling));

@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// is constructed with HoleType.Ceiling whatever holeType is.
 			if (_propsList.Count == 0)
 			{
-				Logging.Log(this, "HoleToolPolygon", "No base properties registered!", LoggingType.Information);
+				Logging.Log(this, "HoleToolPolygon", "No base properties registered!", LoggingType.Info);
 				_propsList.Add(new Torvolio.CaltaRa.Elements.Openings.BaseHoleProperties(HoleType.Ceiling));
 			}
 			_insertionObject = null;
@@ -265,7 +265,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// As in the polygon tool, the added default uses HoleType.Ceiling.
 			if (_propsList.Count == 0)
 			{
-				Logging.Log(this, "HoleToolRectangle", "No base properties registered!", LoggingType.Information);
+				Logging.Log(this, "HoleToolRectangle", "No base properties registered!", LoggingType.Info);
 				_propsList.Add(new Torvolio.CaltaRa.Elements.Openings.BaseHoleProperties(HoleType.Ceiling));
 			}
 			_insertionObject = null;

@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     }
                     catch(Exception ex)
                     {
-                        Logging.Log(this, "TransferPoint", ex.Message, LoggingType.Error);
+                        Logging.Log(this, "TransferPoint", ex.Message, LoggingType.ERROR);
                     }
                     finally
                     {

@@ -1674,7 +1674,7 @@ namespace A {
 
                 AssignNeighbours(openElements);
             } catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Error);
+                Logging.Log(this, e.StackTrace, LoggingType.Report);
             }
         }
 
@@ -1864,7 +1864,7 @@ namespace A {
 
                 return totalShift;
             } catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Error);
+                Logging.Log(this, e.StackTrace, LoggingType.Report);
                 return 0.0;
             }
         }

@@ -304,7 +304,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.both);
             }
         }
         #region Methods for ICyDialogPageProvider
@@ -341,7 +341,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.both);
                 return false;
             }
         }
@@ -359,7 +359,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.both);
                 return false;
             }
         }

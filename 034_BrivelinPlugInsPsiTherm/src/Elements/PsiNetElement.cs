@@ -228,7 +228,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // Drawing errors are logged and swallowed, so one failing mesh does not stop the
                 // view from being built.
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.both);
             }
         }
 

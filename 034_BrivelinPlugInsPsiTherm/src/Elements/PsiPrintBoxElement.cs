@@ -201,7 +201,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (System.Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.both);
             }
         }
 
@@ -348,7 +348,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             catch (System.Exception ex)
             {
                 // Errors are logged without an owning object and are not passed on.
-                Logging.Log( null, ex.StackTrace, LoggingType.Error);
+                Logging.Log( null, ex.StackTrace, LoggingType.both);
             }
 
         }

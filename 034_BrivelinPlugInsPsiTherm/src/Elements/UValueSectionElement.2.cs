@@ -198,7 +198,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // The stack trace is logged without an owning object, and the resize itself is not
                 // rolled back.
-                Logging.Log(null, Exc.StackTrace, LoggingType.Fatal);
+                Logging.Log(null, Exc.StackTrace, LoggingType.FATAL);
             }
         }
 
@@ -388,7 +388,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (Exception Exc)
             {
-                Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
+                Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
             }
         }
 
@@ -418,7 +418,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch (Exception Exc)
             {
-                Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
+                Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
                 // poly is set to null on failure. Insert2DRep and ResizeData both check it before
                 // use.
                 poly = null;
@@ -765,7 +765,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
                         }
                         catch (Exception Exc)
                         {
-                            Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
+                            Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
                         }
                     }
                 } //End Free = false
@@ -948,7 +948,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             {
                 // Any error in the calculation is logged and reported as false. Changes already
                 // made to desProps are kept.
-                Logging.Log(this, Exc.StackTrace, LoggingType.Fatal);
+                Logging.Log(this, Exc.StackTrace, LoggingType.FATAL);
                 return false;
             }
         }

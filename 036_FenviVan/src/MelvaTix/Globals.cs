@@ -11,7 +11,7 @@ namespace FenviVan.MelvaTix
       /// </summary>
       public static void ShowError(System.Exception ex)
       {
-         Logging.Log(null, ex.StackTrace, LoggingType.Error);
+         Logging.Log(null, ex.StackTrace, LoggingType.LogError);
       }
    }
 }

@@ -556,7 +556,7 @@ namespace Torvolio.CyCore.Tools
 			{
 				// Errors are logged and the tool goes on, so a failing key handler never ends the
 				// tool.
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -610,7 +610,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -662,7 +662,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -686,7 +686,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -829,7 +829,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -852,7 +852,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -888,7 +888,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -906,7 +906,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -925,7 +925,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -967,7 +967,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -986,7 +986,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1006,7 +1006,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1026,7 +1026,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1046,7 +1046,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1066,7 +1066,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1103,7 +1103,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1122,7 +1122,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1149,7 +1149,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.Error);
+				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1194,7 +1194,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -1244,7 +1244,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1315,7 +1315,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1389,7 +1389,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1433,7 +1433,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1476,7 +1476,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1630,7 +1630,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.Error);
+				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
 				return 0;
 			}
 		}
@@ -1688,7 +1688,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.Error);
+				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
 				return null;
 			}
 		}

@@ -152,7 +152,7 @@ namespace Torvolio.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Torvolio.PrilaZo.Logging.Log (this, exc.StackTrace, Torvolio.PrilaZo.LoggingType.Fatal);
+				Torvolio.PrilaZo.Logging.Log (this, exc.StackTrace, Torvolio.PrilaZo.LoggingType.CYLT_CRITICAL);
 			}
 		}
 		#endregion Protected_Methods

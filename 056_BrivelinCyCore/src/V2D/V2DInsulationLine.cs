@@ -122,7 +122,7 @@ namespace Torvolio.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
+				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
 				return null;
 			}
 		}
@@ -147,7 +147,7 @@ namespace Torvolio.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
+				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
 				return null;
 			}
 		}
@@ -192,7 +192,7 @@ namespace Torvolio.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
+				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
 				return null;
 			}
 		}
@@ -214,7 +214,7 @@ namespace Torvolio.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
+				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
 			}
 		}
 
@@ -310,7 +310,7 @@ namespace Torvolio.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
+				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
 				return null;
 			}
 			finally
@@ -438,7 +438,7 @@ namespace Torvolio.CyCore.V2D
 			}
 			catch (Exception exc)
 			{
-				Logging.Log (this, exc.StackTrace, LoggingType.Fatal);
+				Logging.Log (this, exc.StackTrace, LoggingType.CYLT_CRITICAL);
 				return;
 			}				
 		}
@@ -530,7 +530,7 @@ namespace Torvolio.CyCore.V2D
             }
             catch (Exception exc)
             {
-                Logging.Log(null, exc.StackTrace, LoggingType.Fatal);
+                Logging.Log(null, exc.StackTrace, LoggingType.CYLT_CRITICAL);
                 return null;
             }
         }

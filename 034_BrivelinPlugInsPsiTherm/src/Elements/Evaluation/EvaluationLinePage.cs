@@ -218,7 +218,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, ex.StackTrace, LoggingType.Error);
+				Logging.Log(this, ex.StackTrace, LoggingType.System);
 				return UpdateDialogDataResult.NoOperation;
 			}
 		}

@@ -103,7 +103,7 @@ namespace FenviVan.MelvaTix.GlobalSettings
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.LOGEXCEPTION);
                 return false;
             }
         }
@@ -127,7 +127,7 @@ namespace FenviVan.MelvaTix.GlobalSettings
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.LOGEXCEPTION);
             }
         }
 
@@ -189,7 +189,7 @@ namespace FenviVan.MelvaTix.GlobalSettings
             catch (Exception ex)
             {
                 // An exception only stops further reading. Flags already set stay true.
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.LOGEXCEPTION);
             }
         }
 
@@ -221,7 +221,7 @@ namespace FenviVan.MelvaTix.GlobalSettings
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.LOGEXCEPTION);
                 return false;
             }
         }

@@ -472,7 +472,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			}
 			catch(Exception e)
 			{
-				Logging.Log(this,"GetMatrix",e.Message, LoggingType.Error);
+				Logging.Log(this,"GetMatrix",e.Message, LoggingType.eError);
 				return null;
 			}
 		}
@@ -579,7 +579,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(null, ex.StackTrace, LoggingType.Error);
+                Logging.Log(null, ex.StackTrace, LoggingType.eError);
                 return null;
             }
         }
@@ -653,7 +653,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.eError);
             }
         }
 
@@ -679,7 +679,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.eError);
             }
         }
 
@@ -692,7 +692,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.eError);
                 return false;
             }
         }

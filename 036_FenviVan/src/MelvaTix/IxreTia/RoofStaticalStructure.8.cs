@@ -472,7 +472,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 }
                 return false;
             }
-            catch { Logging.Log(null, "TestCollisonOfTwoElements", LoggingType.Error); return false; }
+            catch { Logging.Log(null, "TestCollisonOfTwoElements", LoggingType.ERROR); return false; }
         }
         /// <summary>
         /// Mit den Auflagerbalken(aus der Gaube) die ungebrochene Sparren trennen.

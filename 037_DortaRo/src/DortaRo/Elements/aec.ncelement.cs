@@ -269,7 +269,7 @@ namespace DortaRo.Elements
             catch (Exception ex)
             {
                 // Errors are logged and the base notification still runs.
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
             }
 
             base.OnBaseObjectNotification(eventArgs);
@@ -311,7 +311,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
             }
             base.UpdateModified(eventArgs);
         }
@@ -407,7 +407,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
             }
         }
 
@@ -440,7 +440,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
             }
         }
         public void CopyMaterialFrom(AECMaterial material)
@@ -466,7 +466,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
             }
         }
 
@@ -563,7 +563,7 @@ namespace DortaRo.Elements
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+                Logging.Log(this, ex.StackTrace, LoggingType.EssentialException);
             }
         }
         #endregion

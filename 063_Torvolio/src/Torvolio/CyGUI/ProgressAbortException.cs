@@ -44,7 +44,7 @@ namespace Torvolio.CyGUI
 
             // Message is read after the base constructor has set it, so the default text is logged
             // when no message was given.
-            if (log) Logging.Log(null, Message, LoggingType.Information);
+            if (log) Logging.Log(null, Message, LoggingType.MessageOnly);
         }
     }
 }

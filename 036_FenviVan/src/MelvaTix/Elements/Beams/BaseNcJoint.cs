@@ -128,7 +128,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
             }
         }
 
@@ -186,7 +186,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
             }
         }
 
@@ -201,7 +201,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
             }
         }
 
@@ -255,7 +255,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
             }
         }
 
@@ -298,7 +298,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
             }
 
             // This runs even when the block above threw, so the base always gets the update.
@@ -334,7 +334,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
                 return;
             }
         }
@@ -352,7 +352,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
                 return null;
             }
         }
@@ -385,7 +385,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
                 return new List<AECElement> ();
             }
         }
@@ -424,7 +424,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     if (casted != null) return casted;
                 }
                 
-                Torvolio.PrilaZo.Logging.Log(this, "Grrr", LoggingType.Warning);                
+                Torvolio.PrilaZo.Logging.Log(this, "Grrr", LoggingType.WARNING);                
 
                 // Null at this point. Callers such as Bough then throw a NullReferenceException.
                 return casted;
@@ -477,7 +477,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
             }
         }
 

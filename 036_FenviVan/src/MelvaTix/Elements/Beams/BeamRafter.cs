@@ -135,7 +135,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Errors are only logged, so a failure leaves the document unchanged and reports
                 // nothing to the caller.
-                Logging.Log( null, e.StackTrace, Torvolio.PrilaZo.LoggingType.Error );
+                Logging.Log( null, e.StackTrace, Torvolio.PrilaZo.LoggingType.eError );
             }
         }
         #endregion CreateAndInsert()
@@ -230,7 +230,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, Torvolio.PrilaZo.LoggingType.Error );
+                Logging.Log( this, e.StackTrace, Torvolio.PrilaZo.LoggingType.eError );
                 return false;
             }  
         }
@@ -394,7 +394,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, LoggingType.Error );
+                Logging.Log( this, e.StackTrace, LoggingType.eError );
             }
         }
         #endregion Insert2DRep()
@@ -444,7 +444,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, LoggingType.Error );
+                Logging.Log( this, e.StackTrace, LoggingType.eError );
             }
         }
         #endregion UpdateBoughFromProperties()
@@ -512,7 +512,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch( System.Exception e )
             {
-                Logging.Log( this, e.StackTrace, LoggingType.Error );
+                Logging.Log( this, e.StackTrace, LoggingType.eError );
             }
         }
         #endregion UpdateModified()

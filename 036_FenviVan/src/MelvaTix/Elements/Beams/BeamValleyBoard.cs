@@ -278,7 +278,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
                 return null;
             }
 		}
@@ -315,7 +315,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
                 return null;
             }
 		}
@@ -400,7 +400,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
                 return null;
             }
 		}
@@ -481,7 +481,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
                 return null;
             }
 		}
@@ -509,7 +509,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
                 return null;
             }
 		}
@@ -562,7 +562,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
                 return false;
             }
 		}
@@ -591,7 +591,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
             }
 		}
 
@@ -665,7 +665,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
             }
             finally
             {
@@ -688,7 +688,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
             }
 		}
 
@@ -715,7 +715,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.Fatal);
+                Torvolio.PrilaZo.Logging.Log(null, ex.StackTrace, LoggingType.eFatal);
             }
 		}
 	}

@@ -183,7 +183,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Any exception is logged and reported as false, so a bad defaults store does not
                 // break the dialog.
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
                 return false;
             }
         }
@@ -197,7 +197,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
                 return false;
             }
         }
@@ -261,7 +261,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.ERROR);
                 return false;
             }
         }

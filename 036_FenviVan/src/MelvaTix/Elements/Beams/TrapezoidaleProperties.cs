@@ -176,7 +176,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Only the stack trace is logged. The caller sees false and does not get the
                 // exception.
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.Fehler);
                 return false;
             }
         }
@@ -203,7 +203,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.Fehler);
                 return false;
             }
         }
@@ -289,7 +289,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Error);
+                Logging.Log(this, ex.StackTrace, LoggingType.Fehler);
                 return false;
             }
         }

@@ -461,7 +461,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 }
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
             }
         }
 
@@ -517,7 +517,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 }
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
             }
         }
 
@@ -595,7 +595,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return added;
             }
             catch (Exception ex) {
-                Logging.Log(this, ex.StackTrace, LoggingType.Debug);
+                Logging.Log(this, ex.StackTrace, LoggingType.logOnlyFile);
                 return false;
             }
         }
@@ -628,7 +628,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return solidTopPlanes;
             }
             catch (Exception ex) {
-                Logging.Log(this, ex.StackTrace, LoggingType.Debug);
+                Logging.Log(this, ex.StackTrace, LoggingType.logOnlyFile);
                 return null;
             }
         }
@@ -739,7 +739,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return p;
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
                 return null;
             }
         }
@@ -769,7 +769,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 return node;
             }
             catch (Exception e) {
-                Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                Logging.Log(this, e.StackTrace, LoggingType.logOnlyFile);
                 return null;
             }
         }

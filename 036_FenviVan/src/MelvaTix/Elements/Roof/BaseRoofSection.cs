@@ -231,7 +231,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception ee)
             {
-                Logging.Log(this, ee.StackTrace, LoggingType.Debug);
+                Logging.Log(this, ee.StackTrace, LoggingType.eTrace);
             }
         }
 
@@ -300,7 +300,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch
             {
-                Logging.Log(null, "BaseRoofSection.Insert2DRepCreateSectionLine", LoggingType.Debug);
+                Logging.Log(null, "BaseRoofSection.Insert2DRepCreateSectionLine", LoggingType.eTrace);
             }
         }
 
@@ -334,7 +334,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception e)
             {
-                Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                Logging.Log(this, e.StackTrace, LoggingType.eTrace);
             }
         }
 
@@ -518,7 +518,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception e)
             {
-                Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                Logging.Log(this, e.StackTrace, LoggingType.eTrace);
                 return false;
             }
         }
@@ -625,7 +625,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception e)
             {
-                Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                Logging.Log(this, e.StackTrace, LoggingType.eTrace);
             }
         }
 
@@ -688,7 +688,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 catch (Exception e)
                 {
-                    Logging.Log(this, e.StackTrace, LoggingType.Debug);
+                    Logging.Log(this, e.StackTrace, LoggingType.eTrace);
                     return null;
                 }
             }

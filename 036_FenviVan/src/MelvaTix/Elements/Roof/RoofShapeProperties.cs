@@ -287,7 +287,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 				catch (Exception ex)
 				{
-					Logging.Log(null, ex.StackTrace, LoggingType.Debug);
+					Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
 				}
 
 				return;
@@ -330,7 +330,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 				catch (Exception ex)
 				{
-					Logging.Log(null, ex.StackTrace, LoggingType.Debug);
+					Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
 				}
 				return;
 			}
@@ -536,13 +536,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					}
 					catch (Exception ex)
 					{
-						Logging.Log(null, ex.StackTrace, LoggingType.Debug);
+						Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
 					}
 				}
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(null, ex.StackTrace, LoggingType.Debug);
+				Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
 			}
 
 		}
@@ -579,7 +579,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(null, ex.StackTrace, LoggingType.Debug);
+				Logging.Log(null, ex.StackTrace, LoggingType.LogFile);
 			}
 		}
 		#region ICyDialogDefaultsProvider Members

@@ -104,7 +104,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             }
             catch (Exception ex)
             {
-                Logging.Log(this, ex.StackTrace, LoggingType.Debug);
+                Logging.Log(this, ex.StackTrace, LoggingType.LogFile);
                 return false;
             }
         }

@@ -174,7 +174,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			catch (Exception ex)
 			{
 				// Errors are logged and not rethrown out of the finishing handler.
-				Logging.Log(this, ex.StackTrace, LoggingType.Error);
+				Logging.Log(this, ex.StackTrace, LoggingType.eError);
 			}
 		}
 

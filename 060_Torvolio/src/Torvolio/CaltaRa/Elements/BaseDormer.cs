@@ -1610,7 +1610,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				catch (Exception e2)
 				{
-					Logging.Log(this, "ParentStory", e2, LoggingType.Information);
+					Logging.Log(this, "ParentStory", e2, LoggingType.Status);
 					return null;
 				}
 			}
@@ -1625,7 +1625,7 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				catch (Exception e2)
 				{
-					Logging.Log(this, "ParentStory", e2, LoggingType.Information);
+					Logging.Log(this, "ParentStory", e2, LoggingType.Status);
 				}
 			}
 		}

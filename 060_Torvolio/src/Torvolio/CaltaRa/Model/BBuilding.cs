@@ -258,7 +258,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 Logging.Log(this, "OnReconstructReferences",
                     "No stories in this building!",
-                    LoggingType.Debug);
+                    LoggingType.DEBUG);
             }
             else if (_currentStoryGuid == Guid.Empty)
             {
@@ -1334,7 +1334,7 @@ namespace Torvolio.CaltaRa.Model
             }
             catch (Exception ex)
             {
-                Logging.Log(this, "AddStory", ex.Message, LoggingType.Error);
+                Logging.Log(this, "AddStory", ex.Message, LoggingType.ERROR);
                 // Try to fix an broken _building...
                 BaseObjectCollList deleteList = new BaseObjectCollList();
                 foreach (IBaseObject baseObj in newStory.Foils.BaseObjectList)

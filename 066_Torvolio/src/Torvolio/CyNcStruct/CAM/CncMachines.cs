@@ -551,7 +551,7 @@ namespace Torvolio.CyNcStruct.CAM
 						// A result carrying an error text is logged and nothing is placed.
 						if (para.Error != null)
 						{
-							Logging.Log(beam, para.Error, LoggingType.Error);
+							Logging.Log(beam, para.Error, LoggingType.eERROR);
 							return null;
 						}
 						return CNC_PlaceSaw(para, beam);
@@ -561,7 +561,7 @@ namespace Torvolio.CyNcStruct.CAM
 			}
 			catch (Exception e)
 			{
-				Logging.Log(beam, e.StackTrace, LoggingType.Error);
+				Logging.Log(beam, e.StackTrace, LoggingType.eERROR);
 				return null;
 			}
 		}
@@ -617,7 +617,7 @@ namespace Torvolio.CyNcStruct.CAM
 					return null;
 				}
 				catch(Exception e) {
-					Logging.Log(beam,e.StackTrace, LoggingType.Error);
+					Logging.Log(beam,e.StackTrace, LoggingType.eERROR);
 						return null;
 				}
 		}
@@ -659,7 +659,7 @@ namespace Torvolio.CyNcStruct.CAM
 			}
 			catch (Exception e)
 			{
-				Logging.Log(beam, e.StackTrace, LoggingType.Error);
+				Logging.Log(beam, e.StackTrace, LoggingType.eERROR);
 				return null;
 			}
 
@@ -698,7 +698,7 @@ namespace Torvolio.CyNcStruct.CAM
 			}
 			catch (Exception e)
 			{
-				Logging.Log(beam, e.StackTrace, LoggingType.Error);
+				Logging.Log(beam, e.StackTrace, LoggingType.eERROR);
 				return null;
 			}
 		}

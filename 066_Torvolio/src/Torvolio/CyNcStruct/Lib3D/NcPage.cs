@@ -245,7 +245,7 @@ namespace Torvolio.CyNcStruct.Lib3D
 			catch (Exception e)
 			{
 				// On failure the frame is null, which the inverse step in init then receives.
-				Logging.Log(this, e.StackTrace, LoggingType.Error);
+				Logging.Log(this, e.StackTrace, LoggingType.eERROR);
 				return null;
 			}
 		}
