@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.StairConstruction
         ///   <description>If updating could not be performed.</description>
         /// </item> 
         ///  <item>
-        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated"/></term> 
+        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.Collected"/></term> 
         ///   <description>If control´s elements are updated.</description>
         /// </item>
         ///  <item>
@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.StairConstruction
                     ReplacementViewType = aStair.ReplacementViewType;
 
                     UpdateGui();
-                    return UpdateDialogDataResult.DialogUpdated;
+                    return UpdateDialogDataResult.Collected;
                 }
                 else
                 {

@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.StairConstruction
       {
         this.chkStairAperture.Checked = data.StairAperture;
         this.numHeadway.Value = data.Headway;
-        updateDialogDataResult = UpdateDialogDataResult.DialogUpdated;
+        updateDialogDataResult = UpdateDialogDataResult.RefreshDialog;
       }
       else
       {

@@ -243,7 +243,7 @@ namespace Torvolio.PlugIns.StairConstruction
 				this.numFoodrailWidth.Value = this.banister.FoodrailWidth;
 				this.numFoodrailThickness.Value = this.banister.FoodrailThickness;
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.Control;
 			}
 			else
 			{

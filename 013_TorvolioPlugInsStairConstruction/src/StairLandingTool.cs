@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.StairConstruction
 		/// </summary>
 		public StairLandingTool
 			(Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, StairTool.CursorType cursorType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Polyline)
+			: base(doc, foil, undoText, cursor, exclusiveMode, PolyType.ptPolygon)
 		{
 			Application.ShowHtmlHelp("InsertStair", true);
 

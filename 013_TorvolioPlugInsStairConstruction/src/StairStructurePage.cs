@@ -209,7 +209,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 numFlightpanelThicknessNStringboardWidth.Value = props.FlightpanelThickness;
                 numStringboardThickness.Value = props.StringboardThickness;
                 numDistanceStepToStringboard.Value = props.DistanceStepToStringboard;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.DisplayToData;
             }
             else
             {

@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.StairConstruction
         /// <param name="exclusiveMode">No changes of mouse or statusbar pane</param>
         /// <param name="cursorType">Input Mode (Two points/tape worm)</param>
         public StairTool(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode, CursorType cursorType) :
-            base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Polyline)
+            base(doc, foil, undoText, cursor, exclusiveMode, PolyType.POLY)
         {
             Application.ShowHtmlHelp("InsertStair", true);
             // Reuses the shared stair defaults so every new stair starts from the last used

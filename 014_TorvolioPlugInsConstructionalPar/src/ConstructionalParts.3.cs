@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       // construction tool.
       if (args.Sender[0] is BaseWindowConstruction)
       {
-        WindowConstructionTool windowConstructionTool = new WindowConstructionTool(activeView.Document, activeView.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Cursor);
+        WindowConstructionTool windowConstructionTool = new WindowConstructionTool(activeView.Document, activeView.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Along);
         // The second pasted object, if there is one and it is a BSillText, goes along with the
         // window construction; a missing or differently typed second object becomes null.
         windowConstructionTool.InitializationData((BaseWindowConstruction) args.Sender[0], (args.Sender.Count > 1 ? args.Sender[1] : null) as BSillText);
@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
           // A pasted object that is none of the three opening types starts no tool.
           if (baseWindow == null)
             return;
-          WindowTool windowTool = new WindowTool(activeView.Document, activeView.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Cursor);
+          WindowTool windowTool = new WindowTool(activeView.Document, activeView.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Along);
           // As with window constructions, a second pasted object counts as the sill only if it is
           // a BSillText.
           windowTool.Initialize(baseWindow, (args.Sender.Count > 1 ? args.Sender[1] : null) as BSillText);
@@ -410,7 +410,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       // Starts the window tool only for the default window command id; any other id does nothing.
       if (view == null || !view.IsGraphicView || (view.Document == null || !(commandId == ResourceHelper.GetGuid("WindowToolDefault"))))
         return;
-      WindowTool windowTool = new WindowTool(view.Document, view.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Cursor);
+      WindowTool windowTool = new WindowTool(view.Document, view.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Along);
       windowTool.Initialize((string) null);
       view.Document.ToolStack.Push((Tool) windowTool, true);
     }
@@ -420,7 +420,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       // Starts only for the window construction command id.
       if (view == null || !view.IsGraphicView || (view.Document == null || !(commandId == ResourceHelper.GetGuid("WindowToolConstruction"))))
         return;
-      WindowConstructionTool constructionTool = new WindowConstructionTool(view.Document, view.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Cursor);
+      WindowConstructionTool constructionTool = new WindowConstructionTool(view.Document, view.ActiveFoil, Torvolio.CaltaRa.Elements.Wall.InsertionDirection.Along);
       constructionTool.Initialize(null);
       view.Document.ToolStack.Push((Tool) constructionTool, true);
     }

@@ -186,7 +186,7 @@ namespace Torvolio.CyCatalog
         picPreview.Image = _image;
         picPreview.Refresh();
         
-        result = UpdateDialogDataResult.DialogUpdated;
+        result = UpdateDialogDataResult.PutValues;
       }
       updatingDialogData = false;
       return result;

@@ -207,7 +207,7 @@ namespace Torvolio.CyCatalog
 
                     }
 
-                    retVal = UpdateDialogDataResult.DialogUpdated;
+                    retVal = UpdateDialogDataResult.FromObject;
                 }
 
                 // The base height is only editable in ObjectSnap mode; every other drop mode

@@ -153,7 +153,7 @@ namespace Torvolio.CyCatalog
 
             // When updateDialogData is false the result is DialogUpdated, and when it is true the
             // result is DataValidated.
-            UpdateDialogDataResult result = (!updateDialogData ? UpdateDialogDataResult.DialogUpdated :
+            UpdateDialogDataResult result = (!updateDialogData ? UpdateDialogDataResult.TextChanged :
                                                      UpdateDialogDataResult.DataValidated);
 
             this.updatingDialogData = false;

@@ -145,7 +145,7 @@ public partial class InfoTexture : CyDialog
                 numWidth.Value = m_EditImageData.Width;
             }
 
-            updateDialogDataResult = UpdateDialogDataResult.DialogUpdated;
+            updateDialogDataResult = UpdateDialogDataResult.Initialized;
         }
 
         updatingDialogData = false;

@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.SolarPlants
                     numPerformanceRatio.Value = data.PerformanceRatio;
                     _solarParamsControl?.UpdateDialogData(false, data.ReimbursementData);
 
-                    updateDialogDataResult = UpdateDialogDataResult.DialogUpdated;
+                    updateDialogDataResult = UpdateDialogDataResult.AllValuesTransfered;
                 }
             }
             catch (Exception ex)

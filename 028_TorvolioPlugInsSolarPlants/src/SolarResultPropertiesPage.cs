@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.SolarPlants
 					}
 					numOwnConsumptionPercentage.Value = solarResultProperties.OwnConsumptionPercentage;
 					numActualPriceOfPower.Value = solarResultProperties.ActualPriceOfPower;
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.AllNew;
 				}
 				// Runs in both directions so the derived savings and feed-in amounts always use
 				// the share and price just saved or loaded.

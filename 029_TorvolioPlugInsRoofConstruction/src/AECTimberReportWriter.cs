@@ -41,13 +41,13 @@ namespace Torvolio.PlugIns.RoofConstruction {
     public override ExportError Write(ExportMode exportMode) {
       TimberListData exportData = this.Props as TimberListData;
       if (exportData == null)
-        return ExportError.NoData;
+        return ExportError.InvalidData;
       // Builds the list before asking for the file, so data errors surface before any file is
       // created.
       this.genericExportList = GetTimberList(exportData);
       if (exportMode == ExportMode.Printer)
         if (this.GetExportFile() == false)
-          return ExportError.UserAborted;
+          return ExportError.CannotCreateFile;
       return base.Write(exportMode);
     }
 

@@ -270,7 +270,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				numBoardWidth.Value   = cornice.BoardWidth;
 				numHeight.Value       = cornice.Height;
 				numSectionAngle.Value = cornice.Angle;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.modified;
 			}
 			else
 			{

@@ -137,7 +137,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 							break;
 					}
 
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.OkReportChange;
 				}
 				else
 				{					

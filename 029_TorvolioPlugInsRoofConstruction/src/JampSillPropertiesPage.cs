@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				numJambSillHeight.Value=jampsillProps.GetJambSillHeight();
 				numJambSillHeightBE.Value=jampsillProps.GetJambSillHeightBE();
 				FillCboTransferHeight();
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DataReadOnly;
 			}
 			else
 			{

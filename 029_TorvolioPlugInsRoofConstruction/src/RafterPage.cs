@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // Control enabling depends on the radio and check states just set, so it runs
                 // after both switches.
                 this.UpdateControlStates();
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.NO;
             }
             else
             {

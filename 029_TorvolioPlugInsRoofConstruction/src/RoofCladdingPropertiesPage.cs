@@ -152,7 +152,7 @@ namespace Torvolio.PlugIns.RoofConstruction
           }
         }
 
-        result = UpdateDialogDataResult.DialogUpdated;
+        result = UpdateDialogDataResult.FromDataObject;
       }
       else
       {

@@ -923,7 +923,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						// Surfaces are rebuilt and solid geometry is built before the roof is
 						// recorded for undo and inserted.
 						baseRoofShape.RebuildSurfaces(true);
-						AECEvents.FireOnInsertBaseObject(baseRoofShape, new AECEventArgs(null, eAECEventArgsDescription.eNothing));
+						AECEvents.FireOnInsertBaseObject(baseRoofShape, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofShape.ConstructSolidGeometryEx(true, true);
 						document.DocUndoManager.AddElement(baseRoofShape);
 						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.None);
@@ -932,7 +932,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					if (baseRoofMergeGroup != null)
 					{
 						baseRoofMergeGroup.RebuildSurfaces(true, true);
-						AECEvents.FireOnInsertBaseObject(baseRoofMergeGroup, new AECEventArgs(null, eAECEventArgsDescription.eNothing));
+						AECEvents.FireOnInsertBaseObject(baseRoofMergeGroup, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofMergeGroup.ConstructSolidGeometryEx(true);
 						document.DocUndoManager.AddElement(baseRoofMergeGroup);
 						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.None);

@@ -303,7 +303,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 this.numHeight.Value = rs.RoofCreases[this.creaseIndex].Height;
                 this.numProjection.Value = rs.RoofCreases[this.creaseIndex].Projection;
 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Loaded;
             }
             else
             {
@@ -496,7 +496,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                     // Changes under 0.0001 count as no change and do not raise the event.
                     if (Math.Abs(numProjection.Value - oldProjection) > 0.0001)
                     {
-                        AECEventArgs a1 = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
+                        AECEventArgs a1 = new AECEventArgs(Data, eAECEventArgsDescription.ChangingProjection);
                         AECEvents.FireOnInsertBaseObject("RoofSectionPage.ProjectionChanged", a1);
                         // A listener can veto the change by returning the string "CANCEL". The
                         // fields are then reloaded from the unchanged data.

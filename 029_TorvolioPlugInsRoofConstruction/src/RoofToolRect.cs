@@ -21,7 +21,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		/// <summary>
 		/// Two-point rectangle: the start point and Points[1] are opposite corners.
 		/// </summary>
-		public RoofToolRect(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Rectangle2Point)
+		public RoofToolRect(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.TwoPoint)
 		{
 			properties = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseRoofShape), 0) as RoofShapeProperties;
 			if (properties == null)

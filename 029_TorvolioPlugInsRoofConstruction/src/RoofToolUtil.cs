@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				Torvolio.CaltaRa.Model.BStory s = Torvolio.CaltaRa.AECManager.GetStoryFromFoil(doc,foil);
 				BaseRoofShape roof = null;
-				AECEventArgs ae2 = new AECEventArgs(null, eAECEventArgsDescription.eNothing);
+				AECEventArgs ae2 = new AECEventArgs(null, eAECEventArgsDescription.AECREBARPROMPTALLOWED);
 				// The event asks whether an extended roof variant is available. Any returned data
 				// selects the extended shape class.
 				AECEvents.FireOnInsertBaseObject("CreateAndInsertRoof.CheckRoofConsExPlugin", ae2);
@@ -73,7 +73,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					roof.RebuildSurfaces(true);
 
 					// Fire baseobject inserted event
-					AECEvents.FireOnInsertBaseObject(roof, new AECEventArgs(null, eAECEventArgsDescription.eNothing));
+					AECEvents.FireOnInsertBaseObject(roof, new AECEventArgs(null, eAECEventArgsDescription.AECINSERTED));
 
 					// Solid geometry is built before the roof is added to the storey and to the
 					// document. With no storey found, the roof is only inserted into the document.

@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						// straight on as page changes.
 						if (Math.Abs(numDistanceRafterVergeLine.Value - vdp.DistanceRafterVergeLine) > 0.0001)
 						{
-							AECEventArgs eae = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
+							AECEventArgs eae = new AECEventArgs(Data, eAECEventArgsDescription.READ_FLOOR_TO_FLOOR_VALUE);
 							FenviVan.MelvaTix.AECEvents.FireOnInsertBaseObject("VergeDetailsPropertiesPage.RafterDistanceChanged", eae);
 							string s = eae.returnedData as string;
 							// A returned "CANCEL" reloads the controls from the stored properties,
@@ -158,7 +158,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						optDefault.Checked = true;
 						break;
 				}
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.AllUpdated;
 			}
 			else
 			{

@@ -403,7 +403,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				updatingDialogData = true;
 
-                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
+                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
                 AECEvents.FireOnInsertBaseObject("WoodConstructionPage.ShowChkFreeTimberCons", args);
 
                 if (args.returnedData is string returnStr)
@@ -506,7 +506,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             {
             if ((Data is RoofStyleBaseProperties rsp) && (Math.Abs(numMaxRafterDistance.Value - rsp.DefaultCrease.Rafter.MaxDistance) > 0.0001))
             {
-                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
+                AECEventArgs args = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
                 AECEvents.FireOnInsertBaseObject("WoodConstructionPage.RafterDistanceChanged", args);
                 if (args.returnedData is string result && result == "CANCEL")
                 {
@@ -527,10 +527,10 @@ namespace Torvolio.PlugIns.RoofConstruction
                 {
                     if (chkFreeTimberCons.Checked)
                     {
-                        AECEventArgs argsTrue = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
+                        AECEventArgs argsTrue = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
                         AECEvents.FireOnInsertBaseObject("WoodConstructionPage.chkFreeTimberCons_TRUE", argsTrue);
                     } else {
-                        AECEventArgs argsFalse = new AECEventArgs(Data, eAECEventArgsDescription.eNothing);
+                        AECEventArgs argsFalse = new AECEventArgs(Data, eAECEventArgsDescription.eAECEventArgsDescription_DontUpdateFrame);
                         AECEvents.FireOnInsertBaseObject("WoodConstructionPage.chkFreeTimberCons_FALSE", argsFalse);
                         if (argsFalse.returnedData is string result && result == "CANCEL")
                         {

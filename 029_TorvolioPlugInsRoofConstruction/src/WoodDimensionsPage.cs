@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				if (roofStyle != null)
 					if (Math.Abs(this.numRafterHeight.Value - roofStyle.DefaultCrease.Rafter.Height) > 0.0001)
 					{
-						FenviVan.MelvaTix.AECEventArgs eventArgs = new FenviVan.MelvaTix.AECEventArgs(this.Data, FenviVan.MelvaTix.eAECEventArgsDescription.eNothing);
+						FenviVan.MelvaTix.AECEventArgs eventArgs = new FenviVan.MelvaTix.AECEventArgs(this.Data, FenviVan.MelvaTix.eAECEventArgsDescription.eProperties);
 						FenviVan.MelvaTix.AECEvents.FireOnInsertBaseObject("WoodDimensionsPage.RafterChanged", eventArgs);
 						// A listener can veto the edit by putting the string "CANCEL" into
 						// returnedData. Any other value, or null, lets the edit stand.
@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				if (roofStyle != null)
 					if (Math.Abs(this.numRafterWidth.Value - roofStyle.DefaultCrease.Rafter.Width) > 0.0001)
 					{
-						FenviVan.MelvaTix.AECEventArgs eventArgs = new FenviVan.MelvaTix.AECEventArgs(this.Data, FenviVan.MelvaTix.eAECEventArgsDescription.eNothing);
+						FenviVan.MelvaTix.AECEventArgs eventArgs = new FenviVan.MelvaTix.AECEventArgs(this.Data, FenviVan.MelvaTix.eAECEventArgsDescription.eProperties);
 						FenviVan.MelvaTix.AECEvents.FireOnInsertBaseObject("WoodDimensionsPage.RafterChanged", eventArgs);
 						if (eventArgs.returnedData is string r && r == "CANCEL")
 						{
@@ -236,7 +236,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				this.numRidgeValleyRafterWidth.Value = roofStyle.SizeHipValleyRafter.x;
 				this.numRidgeValleyRafterHeight.Value = roofStyle.SizeHipValleyRafter.y;
 				this.numKerfDepth.Value = roofStyle.DefaultKerfDepth;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.FullUpdateOk;
 			}
 			else
 			{

@@ -156,7 +156,7 @@ public class AcadImportDialog : CyDialog
         {
             blockListBox.BlockSelection = acadImportData.BlockList;
             layerListBox.LayerSelection = acadImportData.LayerList;
-            result = UpdateDialogDataResult.DialogUpdated;
+            result = UpdateDialogDataResult.DialogChanged;
         }
 
         // Not reset in a finally block, so an exception in Preview or in the list box setters

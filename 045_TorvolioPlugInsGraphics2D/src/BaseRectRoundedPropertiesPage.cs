@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // four values match anyway.
                 this.numRadiusAllEdges.Value = this.baseRectRoundedProps.ArcSize[0];
 
-                updateResult = UpdateDialogDataResult.DialogUpdated;
+                updateResult = UpdateDialogDataResult.FilledUpdateView;
             }
             else
             {

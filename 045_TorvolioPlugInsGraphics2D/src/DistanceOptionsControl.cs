@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.Graphics2D
 		{
 			// Saves the current distance as the default in the tool-options category and persists
 			// it. If the category is missing, nothing is saved.
-			string toolOptCat = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, ParentTool);
+			string toolOptCat = GlobalConfig.GetCategoryName(CyConfigCategoryType.ToolOptions, ParentTool);
 			CyConfigCategory cat = GlobalConfig.Categories[toolOptCat, true];
 			if (cat != null)
 			{

@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 				numWidth.Value = data.Width;
 				numHeight.Value = data.Height;
 				numSegments.Value = data.NumSegments;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.UpdateSuccessfulContinueUpdate;
 			} else {
 				data.Width = numWidth.Value;
 				data.Height = numHeight.Value;

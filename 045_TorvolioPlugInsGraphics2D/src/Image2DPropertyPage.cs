@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				this.optKeepWidth.Checked = image2DProps.KeepWidth;
 				this.optKeepHeight.Checked = !image2DProps.KeepWidth;
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DoData;
 			}
 			else
 			{

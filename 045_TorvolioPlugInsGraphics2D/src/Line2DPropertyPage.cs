@@ -171,7 +171,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 			chkArrowAtEnd.Checked = line2DProperties.ArrowType == LineArrowType.ArrowAtBoth || line2DProperties.ArrowType == LineArrowType.ArrowAtEnd;
 			chkArrowAtStart.Checked = line2DProperties.ArrowType == LineArrowType.ArrowAtBoth || line2DProperties.ArrowType == LineArrowType.ArrowAtStart;
 			chkArrowAtAllStartPoints.Checked = line2DProperties.ArrowAtAllLines;
-			result = UpdateDialogDataResult.DialogUpdated;
+			result = UpdateDialogDataResult.ValuesValidated;
 		}
 		else
 		{

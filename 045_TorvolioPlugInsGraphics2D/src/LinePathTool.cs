@@ -27,7 +27,7 @@ namespace Torvolio.PlugIns.Graphics2D
         /// <param name="undoText">The localized undo text of this command.</param>
         /// <param name="polyType">The type of the polygon tool.</param>
         public LinePathTool(Document doc, BFoil foil, string undoText, PolyType polyType)
-            : base(doc, foil, undoText, null, ExclusiveMode.Nestable, polyType)
+            : base(doc, foil, undoText, null, ExclusiveMode.None, polyType)
         {
             // redefine some values
             this.restrictToWorkingPlane = false;

@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.Graphics2D
       this.properties = (Line2DProperties) Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof (BaseLine), 0);
       if (this.properties == null)
         this.properties = new Line2DProperties(typeof (BaseLine), 0);
-      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, (object) this);
+      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.TorvolioTool, (object) this);
       CyConfigCategory category = GlobalConfig.Categories[categoryName];
       if (category != null)
         this.distance = category.GetValue<double>("Distance", 0.25);

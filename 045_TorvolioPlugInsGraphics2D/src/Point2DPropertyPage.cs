@@ -22,7 +22,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.numDiameter.Value = data.Diameter;
         this.optCross.Checked = data.DrawingType == PointDrawingType.CrossMark;
         this.optPoint.Checked = data.DrawingType == PointDrawingType.PointMark;
-        dialogDataResult = UpdateDialogDataResult.DialogUpdated;
+        dialogDataResult = UpdateDialogDataResult.Passed;
       }
       else
       {

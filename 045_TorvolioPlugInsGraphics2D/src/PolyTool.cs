@@ -16,7 +16,7 @@ namespace Torvolio.PlugIns.Graphics2D
 		private readonly Filled2DProperties filledProps;
 
 		public PolyTool(Document doc, BFoil foil, string undoText, PolyType polyType)
-			: base(doc, foil, undoText, null, ExclusiveMode.Nestable, polyType)
+			: base(doc, foil, undoText, null, ExclusiveMode.None, polyType)
 		{
 			restrictToWorkingPlane = false;
 			// Uses the registered default properties for BasePoly. If none are registered, it

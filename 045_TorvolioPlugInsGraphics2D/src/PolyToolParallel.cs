@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.Graphics2D
       this.properties = (Filled2DProperties) Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof (BasePoly), 0);
       if (this.properties == null)
         this.properties = new Filled2DProperties(typeof (BasePoly), 0, Filled2DType.Poly);
-      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, (object) this);
+      string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.TorvolioTool, (object) this);
       CyConfigCategory category = GlobalConfig.Categories[categoryName];
       if (category != null)
         this.distance = category.GetValue<double>("Distance", 0.25);

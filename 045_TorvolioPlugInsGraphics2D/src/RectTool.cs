@@ -19,7 +19,7 @@ namespace Torvolio.PlugIns.Graphics2D
 		private readonly Filled2DProperties filledProps;
 
 		public RectTool(Document doc, BFoil foil, string undoText, int nPoints, RectType rectType)
-			: base(doc, foil, undoText, null, ExclusiveMode.Nestable, nPoints, rectType)
+			: base(doc, foil, undoText, null, ExclusiveMode.None, nPoints, rectType)
 		{
 			restrictToWorkingPlane = false;
 			adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Edge;

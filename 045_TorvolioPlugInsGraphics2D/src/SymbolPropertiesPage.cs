@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				chkChangeFillProps.Checked = symbolProps.FillProps != null;
 				chkChangeLineProps.Checked = symbolProps.LineProps != null;
 				txtObjecName.Text = symbolProps.ObjectName;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.SetDialogDataOk;
 			}
 			else	// get dialog data
 			{

@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.Graphics2D
         /// <param name="undoText">The localized undo text of this command.</param>
         /// <param name="triangleType">The type of the triangle tool.</param>
         public TriangleTool(Document doc, BFoil foil, string undoText, TriangleType triangleType)
-            : base(doc, foil, undoText, null, ExclusiveMode.Nestable, triangleType)
+            : base(doc, foil, undoText, null, ExclusiveMode.None, triangleType)
         {
             // redefine some values
             this.restrictToWorkingPlane = false;

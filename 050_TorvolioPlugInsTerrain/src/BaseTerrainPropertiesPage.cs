@@ -130,7 +130,7 @@ namespace Torvolio.Plugins.Terrain
                     numY.Value = baseTerrainProperties.TranslationY;
                     chkAutoHeight.Checked = baseTerrainProperties.AutoHeight;
                     numSegments.Value = baseTerrainProperties.Segments;
-                    result = UpdateDialogDataResult.DialogUpdated;
+                    result = UpdateDialogDataResult.InitFromData;
                 }
                 else
                 {

@@ -127,7 +127,7 @@ namespace Torvolio.Plugins.Terrain
 			{
 				#region Update controls from data
 				textBoxName.Text	= estateProps.ObjectName;
-				result			= UpdateDialogDataResult.DialogUpdated;
+				result			= UpdateDialogDataResult.Default;
 				numericEditorSegmentLength.Value		= estateProps.SegmentLength;
 				#endregion
 			} 

@@ -31,7 +31,7 @@ namespace Torvolio.Plugins.Terrain
 		#region Constructors (1) 
 
 		public EstateToolRectangle(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Normal)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Standard)
 		{
 			if (cursor == null)
 			{

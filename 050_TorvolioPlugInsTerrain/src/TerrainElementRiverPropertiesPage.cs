@@ -329,7 +329,7 @@ namespace Torvolio.Plugins.Terrain
                 numHeight.Value = page.Height;
                 numHeightBelowGround.Value = page.HeightBelowGround;
                 txtName.Text = page.ObjectName;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.UpdatedDialog;
             }
             else
             {

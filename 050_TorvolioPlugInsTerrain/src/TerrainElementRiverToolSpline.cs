@@ -13,7 +13,7 @@ namespace Torvolio.Plugins.Terrain
         /// Opens the base polygon tool as an open path, because a river does not close on itself.
         /// </summary>
         public TerrainElementRiverToolSpline(Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode)
-            : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Open)
+            : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.NotClosed)
         {
             // Uses the shared water properties registered for TerrainElementWater if there are
             // any, so edits made in the tool carry over. Otherwise it builds an instance from the

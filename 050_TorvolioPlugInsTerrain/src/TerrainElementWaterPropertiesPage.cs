@@ -260,7 +260,7 @@ namespace Torvolio.Plugins.Terrain
                 this.numHeight.Value = data.Height;
                 this.numHeightBelowGround.Value = data.HeightBelowGround;
                 this.txtName.Text = data.ObjectName;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Reload;
             }
             base.updatingDialogData = false;
             return result;

@@ -20,7 +20,7 @@ namespace Torvolio.Plugins.Terrain
         private TerrainFormHeightLineProperties props;
 
         public TerrainFormHeightLineToolPolygon(Document doc, BFoil foil, String undoText, Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
-            : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Spline)
+            : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.CatmullRoomSpline)
         {
             if (cursor == null)
                 this.cursor = new CursorCatmullRoomSpline(this);

@@ -24,7 +24,7 @@ namespace Torvolio.Plugins.Terrain
 
         public TerrainFormHollowToolRect(Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode)
            :
-           base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Normal)
+           base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.RectTwoPoints)
         {
             // Without a supplied cursor the tool creates its default one.
             if (cursor == null)

@@ -24,7 +24,9 @@ namespace Torvolio.CyCore
 		/// <summary>
 		///  The bounds completely contain the other bounds.
 		/// </summary>
-		Enclosure
+		Enclosure,
+		// named by the solid subtractions, its own
+		Enclose
 	}
 	#endregion
 

@@ -27,6 +27,12 @@ namespace Torvolio.CyCore
 		/// <summary>the object is not found by hit detection while snapping</summary>
 		NoHitDetection = 0x80,
 		/// <summary>snapping on vertices, extents, interpolations and perpendiculars</summary>
-		All = VertexSnap | OnExtents | OnInterpolation | OnPerpendiculars
+		All = VertexSnap | OnExtents | OnInterpolation | OnPerpendiculars,
+		// the options the elements name, each its own
+		Geo = 0x100,
+		Geometry = 0x200,
+		LINE = 0x400,
+		NONE = 0x800,
+		NoSnap = 0x1000
 	}
 }

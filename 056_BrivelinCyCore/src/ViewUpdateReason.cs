@@ -24,5 +24,19 @@ namespace Torvolio.CyCore
 		reasonAccu,
         /// <summary>Only the temporary (cursor) display changes; the document stays as it is.</summary>
         TemporaryOnly,
+		// named by the tools, dialogs and views of the parts, each its own
+		ActiveFoilChanged,
+		DrawDynamicFast,
+		eNone,
+		eSelection,
+		NONE,
+		Selection,
+		TransientOjectsChanged,
+		Undefined,
+		UpdateCursor,
+		ViewManVisibility,
+		ViewNameChanged,
+		VisibilitiesChanged,
+		Visibility,
 	}
 }

@@ -40,7 +40,7 @@ internal class PlanChildRectangleTool : ToolRectangle
   /// </summary>
   internal PlanChildRectangleTool(Document doc, BFoil foil, string undoText, bool insertPlanChild,
     IViewMap viewMap) :
-    base(doc, foil, undoText, null, ExclusiveMode.Nestable, 2, RectType.Corners)
+    base(doc, foil, undoText, null, ExclusiveMode.Off, 2, RectType.Corners)
   {
     // The start map must be a plan map.
     if(!(this.StartViewMap is ViewMapPlan))
@@ -121,7 +121,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
   /// The standard constructor.
   /// </summary>
   public PlanChildResizeTool(Document doc, BFoil foil, string undoText, BPlanChild planChild, Vector3 fixedPoint) :
-    base(doc, foil, "", null, ExclusiveMode.Nestable, 2, RectType.Corners)
+    base(doc, foil, "", null, ExclusiveMode.Off, 2, RectType.Corners)
   {
     if (planChild == null)
     {

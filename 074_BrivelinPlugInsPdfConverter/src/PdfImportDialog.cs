@@ -110,7 +110,7 @@ namespace Brivelin.PlugIns.PdfConverter
       }
       else
       {
-        rslt = UpdateDialogDataResult.DialogUpdated;
+        rslt = UpdateDialogDataResult.UpdateCanceled;
       }
 
       updatingDialogData = false;

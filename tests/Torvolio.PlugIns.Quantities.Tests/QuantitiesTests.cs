@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.Quantities.Tests
             page.SetDataReference(props);
             var check = (System.Windows.Forms.CheckBox)page.Controls["chkIsEnclosed"];
 
-            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.DialogUpdated, page.Update(false));
+            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.InControls, page.Update(false));
             Assert.True(check.Checked);
             Assert.True(props.IsNew);
 

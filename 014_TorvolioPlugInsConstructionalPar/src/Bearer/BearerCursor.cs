@@ -191,7 +191,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                 // is Height lower. Example: 3.0 - 0.4 gives a bottom at 2.6 and a top at 3.0.
                 if (tool.WallProps.WallType == WallType.Outer)
                 {
-                    level = tool.Story.LevelAtPos(start2d, StoryLevelType.FinishedFloor, false) - tool.WallProps.Height;
+                    level = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
                 }
                 double height = tool.WallProps.Height;
 
@@ -308,7 +308,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                     cursorpos.z = point.z;
                     if (tool.WallProps.WallType == WallType.Outer)
                     {
-                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.FinishedFloor, false) - tool.WallProps.Height;
+                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
                     }
                     base.Draw3D(viewMap, cursorpos);
                     return;
@@ -349,7 +349,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                     {
                         // For Left and Right this uses the already shifted start point, matching
                         // the box that was just built.
-                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.FinishedFloor, false) - tool.WallProps.Height;
+                        cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
                     }
                     base.Draw3D(viewMap, cursorpos);
                 }

@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
         }
         this.edtLength.Value = baseWallProperties.Length;
         this.edtHeight.Value = baseWallProperties.Height;
-        result = UpdateDialogDataResult.DialogUpdated;
+        result = UpdateDialogDataResult.PageUpdated;
       }
       this.updatingDialogData = false;
       return result;

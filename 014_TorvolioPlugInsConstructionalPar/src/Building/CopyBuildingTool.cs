@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		protected override Result TransferPoint(Vector3 point)
 		{
 			base.TransferPoint(point);
-			UpdateAllViews(ViewUpdateReason.None);
+			UpdateAllViews(ViewUpdateReason.eNone);
 			// The first click with no start point only sets the reference point; the copy is made
 			// on the next click.
 			if (translationStart == (Vector3)null)
@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				UpdateAllViews(ViewUpdateReason.InvalidateView);
 				return Result.GoOn;
 			}
-			UpdateAllViews(ViewUpdateReason.None);
+			UpdateAllViews(ViewUpdateReason.eNone);
 			// The second click copies and ends the tool.
 			Copy();
 			return Result.Done;
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		public override void OnDeactivate(Result result)
 		{
 			base.OnDeactivate(result);
-			UpdateAllViews(ViewUpdateReason.SelectionChanged);
+			UpdateAllViews(ViewUpdateReason.eSelection);
 		}
 
 		public override Result Finish(bool aborted)

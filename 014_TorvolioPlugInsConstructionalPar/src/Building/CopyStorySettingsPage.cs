@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     chkNewProjekt.Checked = m_settings.ChangeProject;
                  }
                 this.chkMaxView.Checked = m_settings.MaximizeView;
-                Result = UpdateDialogDataResult.DialogUpdated;
+                Result = UpdateDialogDataResult.DialogChanged;
                 
             }
 

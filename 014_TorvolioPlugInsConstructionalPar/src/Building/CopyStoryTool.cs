@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             : base(settings.TargetDoc, settings.TargetView.ActiveFoil, undoText, cursor, exclusiveMode)
         {
             // Overrides the mode passed in, so the tool is always activated implicitly.
-            exclusivityMode = ExclusiveMode.Nestable;
+            exclusivityMode = ExclusiveMode.implicitActivation;
 
             startViewMap = settings.TargetView.ViewMap;
             story = sourceStory;

@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         /// </summary>
         public ExtendBuildingTool(IViewMap viewMap, Document doc, BFoil foil, string undoText, CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode, int nPoints, RectType rectType, bool showOptionsControl, ChooseType chooseType) : base(doc, foil, undoText, cursor, exclusiveMode, nPoints, rectType)
         {
-            exclusivityMode = ExclusiveMode.Nestable;
+            exclusivityMode = ExclusiveMode.emNone;
             // Only objects of exactly these types are picked; the check compares the exact runtime
             // type, so subclasses do not match.
             reshapeableTypes.Add(typeof(BaseWall));

@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             : base(doc, foil, undoText, cursor, exclusiveMode, false)
         {
             this.copy = copy;
-            this.exclusivityMode = ExclusiveMode.Nestable;
+            this.exclusivityMode = ExclusiveMode.MapOnly;
             this.startViewMap = viewMap;
 
             var foilAEC = this.foil as BFoilAEC;

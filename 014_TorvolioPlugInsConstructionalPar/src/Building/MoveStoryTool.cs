@@ -44,7 +44,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public MoveStoryTool(IViewMap viewMap, Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, bool withReferencePoint)
             : base(doc, foil, undoText, cursor, exclusiveMode)
         {
-            this.exclusivityMode = ExclusiveMode.Nestable;
+            this.exclusivityMode = ExclusiveMode.MapOnly;
             this.startViewMap = viewMap;
 
             if (this.foil is BFoilAEC)

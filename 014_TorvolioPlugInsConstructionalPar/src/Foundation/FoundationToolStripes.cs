@@ -48,7 +48,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         this.wallProps = new BaseStripFoundationProperties(typeof (BaseStripFoundationProperties), 10, true);
 
         CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, wallProps)];
+        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.UNDEFINED, wallProps)];
         wallProps.ReadDefaults(e);
       }
 
@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         this.layoutProps = new BaseLayoutProperties(typeof (BaseStripFoundation), 10, true);
 
         CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, layoutProps)];
+        e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.UNDEFINED, layoutProps)];
         layoutProps.ReadDefaults(e);
       }
       // Instantiate PerVisuMaterials

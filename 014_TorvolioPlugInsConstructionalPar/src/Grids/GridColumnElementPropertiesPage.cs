@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     props.Height = nHeight.Value;
                     // Continuous allows resizing in all directions; otherwise only the width is
                     // resized.
-                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.FitAll;
+                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.Width;
                     props.BorderRight = nBorder.Value;
                     props.IgnoreOpenings = chkIgnoreOpenings.Checked;
                     returnCode = UpdateDialogDataResult.DataValidated;

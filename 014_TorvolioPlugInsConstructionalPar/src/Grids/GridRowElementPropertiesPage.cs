@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     props.Width = numWidth.Value;
                     // Continuous allows resizing in all directions; otherwise only the width is
                     // resized.
-                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.FitAll;
+                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.Width;
                     props.BorderTop = numBorder.Value;
                     props.IgnoreOpenings = chkIgnoreOpenings.Checked;
                     returnCode = UpdateDialogDataResult.DataValidated;

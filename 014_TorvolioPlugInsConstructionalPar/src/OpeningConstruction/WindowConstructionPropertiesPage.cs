@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				// Update the rest
 				this.catalogFileSelector.File = props.ConstructionFile;
 				this.constructionControl.InitializeContent(props);
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DialogValuesToControls;
 			}
 			updatingDialogData = false;
 

@@ -245,7 +245,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// </summary>
 		public HoleToolRectangle(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode,
 			HoleType holeType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Rectangle2Point)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Edge)
 		{
 			restrictToWorkingPlane = false;
 			_holeType = holeType;

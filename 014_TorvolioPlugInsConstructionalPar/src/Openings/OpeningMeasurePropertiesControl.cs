@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			if (!openingProps.ShowMeasure && !openingProps.MeasureInUse)
 			{
 				var e = new CyDialogDefaultsEventArgs();
-				e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, openingProps)];
+				e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.ConfigCategoryTypeInvalid, openingProps)];
 				openingProps.ReadDefaults(e);
 			}
 			// Each assignment below fires a changed handler; the flag stops OnVisualDataChanged

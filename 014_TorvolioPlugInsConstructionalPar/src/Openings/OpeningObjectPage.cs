@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				this.numElementFloorOffset.Value = data.ElementFloorOffset;
 				this.chkAutoElementFloorOffset.Checked = data.AutoElementFloorOffset;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.FromDataToDialog;
 			}
 
 			// Runs in both directions so the offset field's enabled state always matches the

@@ -38,7 +38,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// <param name="doc">Das Dokument in das die Objekte eingefügt werden.</param>
         /// <param name="foil">Die Foil auf die das Werk erstellt wird.</param>
         public WindowTool (Document doc,BFoil foil):
-            this(doc,foil,InsertionDirection.Cursor)
+            this(doc,foil,InsertionDirection.right)
         {		
         }
 

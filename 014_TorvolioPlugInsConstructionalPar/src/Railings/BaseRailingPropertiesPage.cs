@@ -591,7 +591,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.verticalBarOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
                 this.verticalBarOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
                 this.verticalBarWithFastener.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
-                dialogDataUpdated = UpdateDialogDataResult.DialogUpdated;
+                dialogDataUpdated = UpdateDialogDataResult.PageUpdated;
             }
             else
             {

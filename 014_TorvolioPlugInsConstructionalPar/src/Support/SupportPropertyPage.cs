@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 				this.edtDepth.Value = suppProps.Depth;
 				this.edtHeight.Value = suppProps.Height;
 
-				ret = UpdateDialogDataResult.DialogUpdated;
+				ret = UpdateDialogDataResult.Dialog;
 			}
 
 			// Runs in both directions so the height editor is enabled only while a fixed height is

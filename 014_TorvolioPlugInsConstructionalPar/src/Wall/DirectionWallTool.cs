@@ -17,7 +17,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public DirectionWallTool(Document doc, BFoil foil, string undoText) :
             base(doc, foil, undoText, ChooseType.Wall)
         {
-            exclusivityMode = ExclusiveMode.Nestable;
+            exclusivityMode = ExclusiveMode.None;
         }
 
         protected override Tool.Result TransferPoint(Vector3 point)

@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             else
             {
                 prvLineProps.LineProperties.CopyValuesFrom(Props.WallFaceLineProps[0]);
-                okresult = UpdateDialogDataResult.DialogUpdated;
+                okresult = UpdateDialogDataResult.Refresh;
             }
 
             updatingDialogData = false;

@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
                 e.ConfigCategory =
                     (CyConfigCategory)
-                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Object, wallProps)];
+                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Objects, wallProps)];
                 wallProps.ReadDefaults(e);
             }
             // Walls without materials get defaults before the preview materials are built from
@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
                 e.ConfigCategory =
                     (CyConfigCategory)
-                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Object, layoutProps)];
+                        GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Objects, layoutProps)];
                 layoutProps.ReadDefaults(e);
             }
             layoutProps.Materials.InstantiateVisuMaterials(true);

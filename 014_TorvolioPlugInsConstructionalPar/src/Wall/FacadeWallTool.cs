@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     document.Insert(wall, foil, Document.UndoMode.None);
 
                     BaseObjectCollList sj = new BaseObjectCollList();
-                    Torvolio.CaltaRa.Elements.Wall.WallIntersector.AddOneWall(wall, this.foil, IntersectionMode.Always, true, false, sj);
+                    Torvolio.CaltaRa.Elements.Wall.WallIntersector.AddOneWall(wall, this.foil, IntersectionMode.Fillet, true, false, sj);
                     foreach (IBaseObject o in sj)
                     {
                         BaseWall w = (BaseWall)o;
@@ -213,7 +213,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 wallProps = new BaseWallProperties(typeof(FacadeWall), 9, true);
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, wallProps)];
+                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Defaults, wallProps)];
                 wallProps.ReadDefaults(e);
             }
             if (wallProps.Materials.Count == 0)
@@ -226,7 +226,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 layoutProps = new BaseLayoutProperties(typeof(FacadeWall), 9, true);
                 CyDialogDefaultsEventArgs e = new CyDialogDefaultsEventArgs();
-                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Default, layoutProps)];
+                e.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.Defaults, layoutProps)];
                 layoutProps.ReadDefaults(e);
             }
             layoutProps.Materials.InstantiateVisuMaterials(true);

@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // The wall must leave the intersections before it is added again, otherwise its
                 // joins keep the old end geometry.
                 WallIntersector.RemoveOneWallEx(m_CurrentWall, m_CurrentWall.Foil, m_CurrentWall.ParentStory, false, list);
-                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.Always, false, false, list);
+                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.SingleIntersection, false, false, list);
 
                 //Recreates all walls
                 for (int i = 0; i < m_OwnerTool.Walls.Count; i++)
@@ -194,7 +194,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // Reset runs between removal and re-adding, so the wall is intersected again with
                 // its new centre line.
                 m_CurrentWall.Reset();
-                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.Always, false, false, list);
+                WallIntersector.AddOneWall(m_CurrentWall, m_CurrentWall.Foil, IntersectionMode.SingleIntersection, false, false, list);
 
                 //Recreates all walls
                 for (int i = 0; i < m_OwnerTool.Walls.Count; i++)
@@ -303,7 +303,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 //Removes wall from intersections and inserts them again
                 BaseObjectCollList list = new BaseObjectCollList();
                 WallIntersector.RemoveOneWallEx(currentWall, currentWall.Foil, currentWall.ParentStory, false, list);
-                WallIntersector.AddOneWall(currentWall, currentWall.Foil, IntersectionMode.Always, false, false, list);
+                WallIntersector.AddOneWall(currentWall, currentWall.Foil, IntersectionMode.SingleIntersection, false, false, list);
 
                 // The list is reused to rotate the chain so the wall that was just joined sits at
                 // the other end. For example, walls A B C with A current become B C A with index

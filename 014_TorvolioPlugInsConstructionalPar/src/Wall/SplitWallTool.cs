@@ -25,7 +25,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public SplitWallTool(Document doc, BFoil foil, string undoText)
             : base(doc, foil, undoText, ChooseWallTool.ChooseType.Wall)
         {
-            exclusivityMode = ExclusiveMode.Nestable;
+            exclusivityMode = ExclusiveMode.ConstraintsAndSnap;
             cursor = new SplitWallCursor(this);
         }
         protected override Result TransferPoint(Vector3 point)

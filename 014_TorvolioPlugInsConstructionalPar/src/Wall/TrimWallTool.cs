@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public override void OnDeactivate(Tool.Result result)
         {
             base.OnDeactivate(result);
-            this.UpdateAllViews(ViewUpdateReason.None);
+            this.UpdateAllViews(ViewUpdateReason.NONE);
             // The trim wall is taken out of the view manager and put back in, so the change to its
             // transparency reaches every view.
             if(this.wallToTrim != null)
@@ -365,7 +365,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         /// </summary>
         private void UpdateCursor()
         {
-            this.UpdateAllViews(ViewUpdateReason.None);
+            this.UpdateAllViews(ViewUpdateReason.NONE);
 
             if(wallToTrim == null)
             {

@@ -151,7 +151,7 @@ namespace ArConImport {
 					foreach(BaseWall curWall in walls) {
 						BaseWall wall = (BaseWall)curWall;
 						WallIntersector.AddOneWall(wall,
-							wall.Foil, IntersectionMode.Always,
+							wall.Foil, IntersectionMode.CompleteWallLength,
 							false, true, intWalls, true, 0.01);
 					}
 

@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         {
             var partsListProps = Props as PartsListExportProps;
             if (partsListProps == null)
-                return ExportError.NoData;
+                return ExportError.OwnerNotPresent;
 
             List<PlantPartsList> exportPLants = new List<PlantPartsList>();
 
@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
             if ((exportMode == ExportMode.Printer) &&
                 partsListProps.SelectExportFile &&
                 !GetExportFile())
-                return ExportError.UserAborted;
+                return ExportError.Abort;
 
             return base.Write(exportMode);
         }

@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 					numBoundary2.Value = solarReimbursementData.Boundaries[1] * 1000; // Scale unit from MW to kW;
 					numBoundary3.Value = solarReimbursementData.Boundaries[2] * 1000; // Scale unit from MW to kW;
 					numBoundary4.Value = solarReimbursementData.Boundaries[3] * 1000; // Scale unit from MW to kW;
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.SetDataSucceeded;
                 }
 
                 // Raised after either direction, including the initial load, with null sender and

@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // copying half-updated controls back into the data.
             if (this.updatingDialogData == true)
             {
-                return UpdateDialogDataResult.DialogIndeterminate;
+                return UpdateDialogDataResult.Ambigious;
             }
 
             BaseSolarPanelProperties solarpanelProps = this.Data as BaseSolarPanelProperties;
@@ -138,7 +138,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                 this.edtDepth.Value = solarpanelProps.Depth;
                 this.catalogFileSelector.File = solarpanelProps.ObjectFile;
                 this.numPeakPower.Value = solarpanelProps.PeakPower;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.StoppedNoChange;
             }
             
             // When the properties carry no file info, the product and company labels and links are

@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                 if (updateDialogData)
                     result = UpdateDialogDataResult.DataValidated;
                 else
-                    result = UpdateDialogDataResult.DialogUpdated;
+                    result = UpdateDialogDataResult.GetValueSuccess;
             }
             catch (Exception exception)
             {

@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 				// needs at least one crease per side.
 				this.numGradientLeft.Value = pr.SecLeft.RoofCreases[0].Pitch;
 				this.numGradientRight.Value = pr.SecRight.RoofCreases[0].Pitch;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DataDisplayed;
 			}
 			else {
 				pr.SecLeft.RoofCreases[0].Pitch = this.numGradientLeft.Value;

@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 				return UpdateDialogDataResult.DataTypeInvalid;
 			}
 			this.updatingDialogData = true;
-			UpdateDialogDataResult result = UpdateDialogDataResult.DialogUpdated;
+			UpdateDialogDataResult result = UpdateDialogDataResult.DataDisplayed;
 			// Any exception is logged and swallowed. The result then stays DataDisplayed, even in
 			// write mode.
 			try {

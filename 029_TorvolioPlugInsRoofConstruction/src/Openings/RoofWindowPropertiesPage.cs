@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
                 chkAlwaysHorizontal.Checked = props.RevealTopHorizontal;
                 chkAlwaysVertical.Checked = props.RevealBottomVertical;
 				
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.ParamsRetrieved;
 			}
 			// Control enabling follows the property values, so it runs after either direction of
 			// transfer.

@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			}
 			else
 			{
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DataToControlsTransferred;
 			}
 
 			// Must be reset on every path that set it, or all later calls would return Cancel.

@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         #region "Construction and initialization"
 
         public PanelMatrixTool(Document doc, BFoil foil) :
-            base(doc, foil, CyAEC.ResourceHelper.GetString("strSolarPanelPlural"), null, ExclusiveMode.Nestable, 1)
+            base(doc, foil, CyAEC.ResourceHelper.GetString("strSolarPanelPlural"), null, ExclusiveMode.Off, 1)
         {
             // Settings saved by the user win over the preset. If neither category exists, the
             // field defaults stay: 5 by 3 panels, zero gaps and clipping on.
@@ -472,7 +472,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         /// <summary>
         /// The same key is used for loading and saving, and it is derived from this type.
         /// </summary>
-        private static readonly string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, typeof(PanelMatrixTool));
+        private static readonly string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.UserClient, typeof(PanelMatrixTool));
 
         #endregion
 

@@ -81,6 +81,16 @@ namespace FenviVan.MelvaTix
 		ProvideTopSectionLinestyle,
 		// named by the ACP loader
 		Unknown,
+		// named by the roof construction, the roof extension and the start wizard
+		AECINSERTED,
+		AECREBARPROMPTALLOWED,
+		ChangingProjection,
+		CheckRoofConsExPlugin,
+		NoDescription,
+		ObjectCreated,
+		READ_FLOOR_TO_FLOOR_VALUE,
+		eAECEventArgsDescription_DontUpdateFrame,
+		eProperties,
 	
 	}
 }

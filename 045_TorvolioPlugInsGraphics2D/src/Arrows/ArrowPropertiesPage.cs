@@ -78,7 +78,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 this.numWidthArrowHead.Value = this.m_ArrowProperties.WidthArrowHead;
                 this.numHeightArrowHead.Value = this.m_ArrowProperties.HeightArrowHead;
                 this.numArrowWidth.Value = this.m_ArrowProperties.Width;
-                ret = UpdateDialogDataResult.DialogUpdated;
+                ret = UpdateDialogDataResult.DataOK;
             }
 			this.updatingDialogData = false;
 

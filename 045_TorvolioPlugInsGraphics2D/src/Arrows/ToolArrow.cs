@@ -160,7 +160,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             // Reinitialising the arrow cursor makes the preview show the new settings.
             if(cursor is CursorArrow)
                 ((CursorArrow)cursor).Initialize();
-            UpdateAllViews(ViewUpdateReason.SelectionChanged);
+            UpdateAllViews(ViewUpdateReason.Selection);
         }
 
         public override BasePropertiesCollList Properties

@@ -32,7 +32,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     #region ctor
 
     public ToolCopyParallel(Document doc, BFoil foil, BaseObject sourceObject)
-      : base(doc, foil, null, null, ExclusiveMode.Nestable)
+      : base(doc, foil, null, null, ExclusiveMode.None)
     {
       restrictToWorkingPlane = false;
       restrictToStartViewMap = true;
@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
     private void LoadConfig()
     {
-      string categoryName = Torvolio.PrilaZo.GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, this);
+      string categoryName = Torvolio.PrilaZo.GlobalConfig.GetCategoryName(CyConfigCategoryType.Core, this);
       CyConfigCategory category = Torvolio.PrilaZo.GlobalConfig.Categories[categoryName];
       if (category != null)
       {

@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       else
       {
         UpdateDialogDataResult retVal = (updateDialogData ? UpdateDialogDataResult.DataValidated :
-                                                            UpdateDialogDataResult.DialogUpdated);
+                                                            UpdateDialogDataResult.Uptodate);
         updatingDialogData = false;
         return retVal;
       }

@@ -190,7 +190,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       {
         // 2.: Set data to page: 
         //     Retrieve from the structure and set all data to the page controls.
-        result = UpdateDialogDataResult.DialogUpdated;
+        result = UpdateDialogDataResult.UpdateDialogDataSetPageControls;
       }
       updatingDialogData = false;
       return result;

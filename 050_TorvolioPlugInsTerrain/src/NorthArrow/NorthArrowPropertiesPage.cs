@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
           numRotation.Value = northArrowProperties.Rotation;
 
           // Indicate that the dialog controls were set with respect to the data.
-          result = UpdateDialogDataResult.DialogUpdated;
+          result = UpdateDialogDataResult.UpdateDialogDataSetPageControls;
         }
       }
       finally

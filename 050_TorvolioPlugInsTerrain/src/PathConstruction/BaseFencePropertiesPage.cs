@@ -515,7 +515,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedVBarOffsetX.Enabled = notMatrix;
         this.nedVBarOffsetY.Enabled = notMatrix;
         this.chkVFastener.Enabled = notMatrix;
-        result = UpdateDialogDataResult.DialogUpdated;
+        result = UpdateDialogDataResult.Loaded;
       }
       else
       {

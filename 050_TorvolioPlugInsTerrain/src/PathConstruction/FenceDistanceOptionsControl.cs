@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         private void btnDefault_Click(object sender, EventArgs e)
         {
             string configCategoryFreeRoofOptions;
-            configCategoryFreeRoofOptions = GlobalConfig.GetCategoryName(CyConfigCategoryType.Tool, ParentTool);
+            configCategoryFreeRoofOptions = GlobalConfig.GetCategoryName(CyConfigCategoryType.ToolOptions, ParentTool);
             CyConfigCategory objCategory = GlobalConfig.Categories[configCategoryFreeRoofOptions, true];
 
             if (objCategory != null)

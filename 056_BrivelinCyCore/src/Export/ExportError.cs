@@ -11,5 +11,20 @@ namespace Torvolio.CyCore.Export
 		AppError,
 		PrintErrorExportFile,
 		PrintErrorUnKnown,
+		// the outcomes the report writers of the plug-ins name, each its own
+		Abort,
+		CancelByUser,
+		CannotCreateFile,
+		ExportFileNotExisting,
+		ExportFileNotSet,
+		FILE_NOT_AVAILABLE,
+		IllegalArgument,
+		InvalidData,
+		InvalidProperties,
+		NoEnvironment,
+		NothingToExport,
+		NULL_REPORT,
+		OwnerNotPresent,
+		UnknownType,
 	}
 }

@@ -132,7 +132,7 @@ namespace Torvolio.CyCore.Export
             }
             else
             {
-                retVal = UpdateDialogDataResult.DialogUpdated;
+                retVal = UpdateDialogDataResult.DataToDialogSuccessful;
             }
             updatingDialogData = false;
             return retVal;

@@ -63,7 +63,7 @@ namespace Torvolio.CyCore.Settings
 				textBoxNetworkLicenceLocation.Text = settings.LicenceNetFilePath;
 				numericUpDownSecondsInterval.Value = settings.NetWorkCheckInterval;
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.getDone;
 			}
 			else
 			{

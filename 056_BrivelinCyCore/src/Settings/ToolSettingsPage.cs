@@ -115,7 +115,7 @@ namespace Torvolio.CyCore.Settings
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
 			{
-				result =  UpdateDialogDataResult.DialogUpdated;
+				result =  UpdateDialogDataResult.getDone;
 			}
 			else
 			{

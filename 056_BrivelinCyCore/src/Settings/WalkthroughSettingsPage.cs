@@ -93,7 +93,7 @@ namespace Torvolio.CyCore.Settings
 				numericEditorRotationSpeed.Value		= settings.RotationSpeed;
 				numericEditorShiftSpeedupFactor.Value	= settings.ShiftSpeedupFactor;
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.getDone;
 			}
 			else
 			{

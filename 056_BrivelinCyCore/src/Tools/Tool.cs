@@ -52,6 +52,18 @@ namespace Torvolio.CyCore.Tools
 			ActiveToolExclusive,
 			// named by the surface editor
 			Edit,
+			// named by the plug-ins' tools, each its own (the tool stack aborts only Exclusive tools)
+			ConstraintsAndSnap,
+			DoNotKillFormerTool,
+			emNone,
+			implicitActivation,
+			MapOnly,
+			NoExclusivity,
+			None,
+			NonExclusive,
+			NotExclusive,
+			Off,
+			Without,
 		}
 
 		/// <summary>

@@ -20,7 +20,16 @@ namespace Torvolio.CyCore.Tools
 			Polygon,
 			Closed,
 			Concave,
-			Spline
+			Spline,
+			// named by the tools of the parts, each its own
+			CatmullRoomSpline,
+			Line,
+			Linestrip,
+			NotClosed,
+			OpenPoly,
+			POLY,
+			ptPolygon,
+			Whole
 		}
 
 		protected Poly3 poly;

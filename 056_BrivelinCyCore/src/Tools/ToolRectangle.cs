@@ -22,7 +22,13 @@ namespace Torvolio.CyCore.Tools
 			Rotated,
 			rtCenterSize,
 			tConvex,
-			Horizontal
+			Horizontal,
+			// named by the tools of the parts, each its own
+			Edge,
+			Rectangular,
+			RectTwoPoints,
+			Standard,
+			TwoPoint
 		}
 
 		protected Vector3List points;

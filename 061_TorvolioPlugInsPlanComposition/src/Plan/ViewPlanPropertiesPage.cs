@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                 // which holds the value, is the one read back.
                 if (cboScale.SelectedIndex < 0)
                     chkScaleEdit.Checked = true;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.ValueEqualized;
             }
             // Exactly one of the two scale inputs is enabled, following the check box, after
             // either direction of update.

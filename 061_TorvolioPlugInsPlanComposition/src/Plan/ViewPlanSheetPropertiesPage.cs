@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                 // OnNonVisualParamChanged.
                 linePropertiesPreview1.LineProperties = props.LineProps;
                 chkShowSheet.Checked = props.ShowSheet;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.ValueEqualized;
             }
             updatingDialogData = false;
             return result;

@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                  linePropertiesPreview1.LineProperties = planchildDialogData.LineProps;
                  chkShowFrame.Checked = planchildDialogData.ShowFrame;
 
-                 result = UpdateDialogDataResult.DialogUpdated;
+                 result = UpdateDialogDataResult.ReadFromData;
             }
 
             // The flag is not reset if a setter throws, and later calls would then return Ok

@@ -29,7 +29,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       BFoil foil,
       string undoText,
       BPlanChild planChild)
-      : base(doc, foil, undoText, null, ExclusiveMode.Nestable)
+      : base(doc, foil, undoText, null, ExclusiveMode.Off)
     {
       if (planChild == null)
       {

@@ -32,7 +32,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       BFoil foil,
       string undoText,
       ViewMap2D viewMap)
-      : base(doc, foil, undoText, null, ExclusiveMode.Nestable)
+      : base(doc, foil, undoText, null, ExclusiveMode.Off)
     {
       if (viewMap == null)
       {

@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		/// </summary>
 		/// <returns>
 		/// <para><see cref="UpdateDialogDataResult.NoOperation" /> - if nothing changed</para>
-		/// <para><see cref="UpdateDialogDataResult.DialogUpdated" /> - if the data base and the dialog-data are unchanged and have changed</para>
+		/// <para><see cref="UpdateDialogDataResult.DataBaseChanged" /> - if the data base and the dialog-data are unchanged and have changed</para>
 		/// <para><see cref="UpdateDialogDataResult.DataValidated" /> - if the visual parameters has changed (such as the position-vector or the orientations, but not the parameter which will affect the model entity edges)</para>
 		/// <para><see cref="UpdateDialogDataResult.ParameterChanged" /> - if the parameter which will affect the model entity edges were changed</para>
 		/// <para><see cref="UpdateDialogDataResult.MaterialChanged" /> - if a matiral has changed</para>
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 
 					// Filling the controls from the node returns DataBaseChanged although only the
 					// dialog changed.
-					return UpdateDialogDataResult.DialogUpdated;
+					return UpdateDialogDataResult.DataBaseChanged;
 				}
 
 				// database needs to be updated?

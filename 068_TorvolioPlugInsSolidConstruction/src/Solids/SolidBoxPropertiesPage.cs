@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     numDepth.Value = boxNode.Depth;
                     numHeight.Value = boxNode.Height;
 
-                    return UpdateDialogDataResult.DialogUpdated;
+                    return UpdateDialogDataResult.LoadDataToUI;
                 }
 
                 boxNode.Name = txtName.Text;

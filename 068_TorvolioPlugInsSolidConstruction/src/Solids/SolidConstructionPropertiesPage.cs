@@ -176,7 +176,7 @@ public class SolidConstructionPropertiesPage : CyUserDialogPage
 			{
 				chkShowMaterial.Checked = sp.ShowMaterial;
 			
-				return UpdateDialogDataResult.DialogUpdated;
+				return UpdateDialogDataResult.ok;
 			}
 		}
 		finally

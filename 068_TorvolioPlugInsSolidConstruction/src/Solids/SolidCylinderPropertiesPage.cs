@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     numHeight.Value = cylNode.Height;
                     numSegments.Value = cylNode.Segments;
 
-                    return UpdateDialogDataResult.DialogUpdated;
+                    return UpdateDialogDataResult.LoadDataToUI;
                 }
 
                 cylNode.Name = txtName.Text;

@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					numWidth.Value = csgNodePlane.Width;
 					numDepth.Value = csgNodePlane.Depth;
 					numHeight.Value = csgNodePlane.Height;
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.Display;
 				}
 				else
 				{

@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					numWidth.Value = node.Width;
 					numDepth.Value = node.Depth;
 					numHeight.Value = node.Height;
-					return UpdateDialogDataResult.DialogUpdated;
+					return UpdateDialogDataResult.ChangedPage;
 				}
 			}
 			finally {

@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					chkObjects.Checked = solidSubtractionProperties.ObjectSubtraction;
 					objectScopeSelector.Selection = solidSubtractionProperties.ObjectFoils;
 					objectTypeSelector.ExcludedTypes = solidSubtractionProperties.ExcludedObjectTypes;
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.Display;
 				}
 				// Enabling follows the stored flags, which in both directions match the checkboxes
 				// by now, so a cleared box disables its scope and type controls.

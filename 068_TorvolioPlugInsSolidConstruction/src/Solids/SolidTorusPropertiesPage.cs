@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					numTubeRadius.Value = node.TubeRadius;
 					numTorusSegments.Value = node.TorusSegments;
 					numSegments.Value = node.TubeSegments;
-					return UpdateDialogDataResult.DialogUpdated;
+					return UpdateDialogDataResult.ChangedPage;
 				}
 			}
 			finally {

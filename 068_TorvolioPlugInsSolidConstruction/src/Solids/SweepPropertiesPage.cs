@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
           this.numWidth.Value = bounds.Width;
           this.numHeight.Value = bounds.Height;
 
-          result = UpdateDialogDataResult.DialogUpdated;
+          result = UpdateDialogDataResult.DataFilled;
         }
         else
         {

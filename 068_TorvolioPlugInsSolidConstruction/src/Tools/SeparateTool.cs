@@ -43,7 +43,7 @@ public class SeparateTool : ToolChooseObject {
     public SeparateTool(Document doc, BFoil foil, bool dissolve)
         : base(doc, foil, ResourceHelper.GetString("strEditObjectsSeparate")) {
         // Selecting the operand must not lock out other tools, so no exclusive mode is requested.
-        exclusivityMode = ExclusiveMode.Nestable;
+        exclusivityMode = ExclusiveMode.None;
 
         this.dissolve = dissolve;
         // Only solid constructions are offered by the object detection, so a hit always yields a

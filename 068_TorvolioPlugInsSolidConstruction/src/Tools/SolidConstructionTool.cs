@@ -33,7 +33,7 @@ public class SolidConstructionTool : ToolOnePoint, IFileBasedTool {
     /// </param>
     public SolidConstructionTool(Document doc, BFoil foil)
         : base(doc, foil, ResourceHelper.GetString("strSolidConstruction"),
-        null, ExclusiveMode.Nestable) {
+        null, ExclusiveMode.None) {
         // Solids can be placed off the working plane, since their height is applied as a separate
         // offset.
         restrictToWorkingPlane = false;

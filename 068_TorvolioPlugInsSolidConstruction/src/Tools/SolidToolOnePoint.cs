@@ -32,7 +32,7 @@ public class SolidToolOnePoint : ToolOnePoint {
     /// </param>
     public SolidToolOnePoint(Document doc, BFoil foil, PrimitiveType primitiveType,
         bool createSubtraction)
-        : base(doc, foil, SolidConstruction.GetString(primitiveType), null, ExclusiveMode.Nestable) {
+        : base(doc, foil, SolidConstruction.GetString(primitiveType), null, ExclusiveMode.None) {
         restrictToWorkingPlane = false;
         // Snapping is limited to end points of existing objects.
         adjustAtObjectFlags = SnapOnObjectFlags.Vertex;

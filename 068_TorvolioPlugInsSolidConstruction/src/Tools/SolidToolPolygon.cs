@@ -33,7 +33,7 @@ public class SolidToolPolygon : ToolPolygon {
     /// </param>
     public SolidToolPolygon(Document doc, BFoil foil)
         : base(doc, foil, SolidConstruction.GetString(PrimitiveType.Extrusion), null,
-              ExclusiveMode.Nestable, PolyType.Concave) {
+              ExclusiveMode.None, PolyType.Concave) {
         // Polygons may lie in any plane, given by a reference plane or taken from the polygon
         // itself.
         restrictToWorkingPlane = false;

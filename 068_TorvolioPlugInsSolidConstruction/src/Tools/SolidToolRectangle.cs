@@ -36,7 +36,7 @@ public class SolidToolRectangle : ToolRectangle {
     /// The primitive type to construct this solid element of
     /// </param>
     public SolidToolRectangle(Document doc, BFoil foil, PrimitiveType primitiveType, bool createSubtraction)
-        : base(doc, foil, SolidConstruction.GetString(primitiveType), null, ExclusiveMode.Nestable, 2,
+        : base(doc, foil, SolidConstruction.GetString(primitiveType), null, ExclusiveMode.None, 2,
         RectType.Unconstrained) {
         // The rectangle may lie in any plane, given by a typed-in normal.
         restrictToWorkingPlane = false;

@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolRotation (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil)
       : base (doc, foil, SolidConstruction.GetString (PrimitiveType.Rotation), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable, false)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, false)
     {
       this.restrictToWorkingPlane = false;
 

@@ -11,7 +11,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     public SolidToolSplit3D (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, Torvolio.CaltaRa.Elements.BaseSolidConstruction subject)
       : base (doc, foil, ResourceHelper.GetString ("strEditObjectsSplit"))
     {
-      this.exclusivityMode = Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable;
+      this.exclusivityMode = Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity;
       this.restrictToWorkingPlane = false;
       this.restrictToStartViewMap = true;
       this.subject = subject;

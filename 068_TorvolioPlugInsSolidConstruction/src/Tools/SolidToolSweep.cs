@@ -27,8 +27,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolSweep (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, bool closedPoly)
       : base (doc, foil, SolidConstruction.GetString (PrimitiveType.Sweep), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.Nestable,
-              closedPoly ? PolyType.Closed : PolyType.Open)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity,
+              closedPoly ? PolyType.Closed : PolyType.Whole)
     {
       this.adjustAtObjectFlags = Torvolio.CyCore.Tools.Tool.SnapOnObjectFlags.All;
       this.restrictToWorkingPlane = false;

@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             else
             {
                 rbAlleKomponent.CheckedIndex = (int)data.SearchOptions;
-                updResult = UpdateDialogDataResult.DialogUpdated;
+                updResult = UpdateDialogDataResult.UpdateFromSource;
             }
 
             updatingDialogData = false;

@@ -241,7 +241,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             }
             else 
             {   
-                return ExportError.NoData;             
+                return ExportError.IllegalArgument;             
             }
             // Assigned before base.Write so the collected rows, possibly none, are in place when
             // it runs.
@@ -252,7 +252,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             if (exportMode == ExportMode.Printer)
             {
                 if (!GetExportFile())
-                    return ExportError.UserAborted;
+                    return ExportError.ExportFileNotSet;
             }
 
 

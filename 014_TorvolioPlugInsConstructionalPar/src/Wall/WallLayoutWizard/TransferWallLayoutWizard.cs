@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 				_optCurrentFoil.Checked = _wallLayoutData.SearchOptions == ItemListSearchOptions.CurrentFoil;
 				_optSelectedElements.Checked = _wallLayoutData.SearchOptions == ItemListSearchOptions.SelectedElements;
 				OnWallTypeChanged();
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.UpdateUI;
 			}
 			updatingDialogData = false;
 			return result;

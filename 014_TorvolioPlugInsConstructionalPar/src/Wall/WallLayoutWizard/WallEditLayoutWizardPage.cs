@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 rboSelectedWalls.Checked = WallLayoutData.SearchOptions == ItemListSearchOptions.SelectedElements;
 
 			    ComputeWallTypesInGrid();
-			    res = UpdateDialogDataResult.DialogUpdated;
+			    res = UpdateDialogDataResult.Dialog;
 		    }
 
 		    // The flag is reset only on normal return. An exception in ComputeWallTypesInGrid

@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 optCurrentFoil.Checked = wallLayoutData.SearchOptions == ItemListSearchOptions.CurrentFoil;
                 optSelectedWalls.Checked = wallLayoutData.SearchOptions == ItemListSearchOptions.SelectedElements;
                 fillDgv();
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.TransferredDataToControls;
             }
             updatingDialogData = false;
             return result;

@@ -155,7 +155,7 @@ namespace Torvolio.CyCore.Settings {
             UpdateDialogDataResult result;
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Retrieved;
             }
             else
             {

@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
                 {
                     this.numRowDistance.Value = properties.DistanceToNext;
                     this.chkDistanceForAll.Checked = properties.UseCommonRowDistance;
-                    result = UpdateDialogDataResult.DialogUpdated;
+                    result = UpdateDialogDataResult.DataUpdated_WOActualizingDialogData;
                 }
 
                 var selIndex = this.cboSelDistance.SelectedIndex;

@@ -385,7 +385,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                 numProjHeight.Value = data.ModulProjectionHeight;
 
                 FillClampComboboxes(false);
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.OK_DataNotChanged;
             }
 
             // Done on both directions so the editor states always follow the current data after

@@ -409,7 +409,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 
 				SetClampComobox(false);
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.loaded;
 			}
 
 			numDistanceBetween.Editable = true;

@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         private Poly3 currentPoly;
         private readonly IDictionary<IViewMapGeo, Poly3> viewMapPolys = new Dictionary<IViewMapGeo, Poly3>();
         
-        public ToolRemoveAreaHole(Document doc, BFoil foil) : base(doc, foil, null, null, ExclusiveMode.Nestable)
+        public ToolRemoveAreaHole(Document doc, BFoil foil) : base(doc, foil, null, null, ExclusiveMode.DoNotKillFormerTool)
         {
             restrictToWorkingPlane = false;
             initializeAreaHoles();

@@ -20,7 +20,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         private BaseSolarArea area;
         private GridIndex gridIndex;
 
-        public ToolRemoveModule(Document doc, BFoil foil) : base(doc, foil, string.Empty, null, ExclusiveMode.Nestable)
+        public ToolRemoveModule(Document doc, BFoil foil) : base(doc, foil, string.Empty, null, ExclusiveMode.DoNotKillFormerTool)
         {
             restrictToWorkingPlane = false;
             cursor = new CursorEditModule(this);

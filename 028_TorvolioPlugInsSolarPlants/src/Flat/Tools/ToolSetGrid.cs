@@ -30,13 +30,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         /// </summary>
         /// <param name="doc">Doc</param>
         /// <param name="foil">Foil to add grid to</param>
-        public ToolSetGrid(Document doc, BFoil foil) : base(doc, foil, Strings.strToolSetGrid, null, ExclusiveMode.Nestable)
+        public ToolSetGrid(Document doc, BFoil foil) : base(doc, foil, Strings.strToolSetGrid, null, ExclusiveMode.DoNotKillFormerTool)
         {
             restrictToWorkingPlane = false;
         }
 
         public ToolSetGrid(Document doc, BFoil foil, string undoText) 
-            : base(doc, foil, undoText, null, ExclusiveMode.Nestable)
+            : base(doc, foil, undoText, null, ExclusiveMode.DoNotKillFormerTool)
         {
             restrictToWorkingPlane = false;
         }

@@ -173,7 +173,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					numericEditor7.Value = evaluationLineProperties.TextHeight2;
 					numericEditor5.Value = evaluationLineProperties.TextHeight3;
 
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.DialogOnlyChanged;
 				}
 				else
 				{

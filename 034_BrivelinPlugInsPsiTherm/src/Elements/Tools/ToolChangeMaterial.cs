@@ -28,7 +28,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 		}
 		public ToolChangeMaterial(IViewMap viewMap, Document doc, BFoil foil, string undoText, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, null, exclusiveMode)
 		{
-			exclusivityMode = ExclusiveMode.Nestable;
+			exclusivityMode = ExclusiveMode.None;
 			// Only poly and rect super elements can be picked.
 			int value = this.includeTypes.Add(typeof(SuperElementPoly));
 			this.includeTypes.Add(typeof(SuperElementRect));

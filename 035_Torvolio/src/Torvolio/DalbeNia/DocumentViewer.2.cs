@@ -59,7 +59,7 @@ namespace Torvolio.DalbeNia
                     view.ViewName = newName;
 
                     //Update all views/maps
-                    view.ViewMap.UpdateView(ViewUpdateReason.ViewSettings, view.ViewMap);
+                    view.ViewMap.UpdateView(ViewUpdateReason.ViewNameChanged, view.ViewMap);
                 }
 
                 //Update the title bar
@@ -116,7 +116,7 @@ namespace Torvolio.DalbeNia
                     view.ViewName = e.TreeNode.Text;
 
                     // Update view maps
-                    view.ViewMap.UpdateView(ViewUpdateReason.ViewSettings, view.ViewMap);
+                    view.ViewMap.UpdateView(ViewUpdateReason.ViewNameChanged, view.ViewMap);
 
                     //Default view category update
                     RefreshDocumentNode(doc1);

@@ -29,13 +29,13 @@ namespace FenviVan.MelvaTix.IxreTia
             RoofEdgeListData props = this.Props as RoofEdgeListData;
             if (props == null)
             {
-                return ExportError.NoData;
+                return ExportError.NULL_REPORT;
             }
             RoofEdgeListElements elements = new RoofEdgeListElements(props.RoofCollection);
             this.genericExportList = elements.GetRoofEdgeList();
             if ((exportMode == ExportMode.Printer) && !this.GetExportFile())
             {
-                return ExportError.PrintErrorExportFile;
+                return ExportError.FILE_NOT_AVAILABLE;
             }
             return base.Write(exportMode);
         }

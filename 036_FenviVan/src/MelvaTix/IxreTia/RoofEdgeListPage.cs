@@ -99,7 +99,7 @@ namespace FenviVan.MelvaTix.IxreTia
             else
             {
                 updatingDialogData = true;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.GUI;
             }
             updatingDialogData = false;
 

@@ -29,13 +29,13 @@ namespace FenviVan.MelvaTix.IxreTia
             RoofSurfaceListData props = this.Props as RoofSurfaceListData;
             if (props == null)
             {
-                return ExportError.NoData;
+                return ExportError.NULL_REPORT;
             }
             RoofSurfaceListElements elements = new RoofSurfaceListElements(props.RoofCollection);
             this.genericExportList = elements.GetRoofSurfaceList();
             if ((exportMode == ExportMode.Printer) && !this.GetExportFile())
             {
-                return ExportError.PrintErrorExportFile;
+                return ExportError.FILE_NOT_AVAILABLE;
             }
             return base.Write(exportMode);
         }

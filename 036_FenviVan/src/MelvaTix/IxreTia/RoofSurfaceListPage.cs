@@ -100,7 +100,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			if (!updateDialogData)
 			{
 				updatingDialogData = true;
-				res = UpdateDialogDataResult.DialogUpdated;
+				res = UpdateDialogDataResult.UpdatingNecessary;
 			}
 			else
 			{

@@ -339,7 +339,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			if(!updateDialogData)
 			{
 				updatingDialogData = true;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.UpdateSucceedContinue;
 			}
 			else
 			{

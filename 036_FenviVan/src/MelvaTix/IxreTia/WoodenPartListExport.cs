@@ -36,7 +36,7 @@ namespace FenviVan.MelvaTix.IxreTia
         {
             WoodenPartListData data = this.Props as WoodenPartListData;
             if (data == null)
-                return ExportError.AppError;
+                return ExportError.UnknownType;
 
             WoodenPartListInfo info = new WoodenPartListInfo(withPanels, data.RoofCollection, data.RestCollection);
             List<IxreTia.WoodenListStory> tree = info.GetWoodenPartList(data.SelectedTimbers);
@@ -45,7 +45,7 @@ namespace FenviVan.MelvaTix.IxreTia
             // produced solids.
             if (tree == null || tree.Count <= 0)
             {
-                return ExportError.NoData;
+                return ExportError.NothingToExport;
             }
 
             genericExportList = tree;
@@ -56,7 +56,7 @@ namespace FenviVan.MelvaTix.IxreTia
             {
                 if (!GetExportFile())
                 {
-                    return ExportError.NoData;
+                    return ExportError.NothingToExport;
                 }
             }
 

@@ -759,7 +759,7 @@ namespace Torvolio.CaltaRa
                 foilFillPropertiesDialog.Initialize(bfoilAEC, tpvm, baseList);
                 if (foilFillPropertiesDialog.ShowDialog() == DialogResult.OK)
                 {
-                    tpvm.ViewManDoc.UpdateAllViews(ViewUpdateReason.None, null);
+                    tpvm.ViewManDoc.UpdateAllViews(ViewUpdateReason.Undefined, null);
                 }
             }
         }

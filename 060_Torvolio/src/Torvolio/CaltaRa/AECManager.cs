@@ -134,7 +134,7 @@ public sealed partial class AECManager
 		IORegister iORegister = new IORegister(Torvolio.CaltaRa.Resources.Strings.strLayoutFileDescription);
 		iORegister.Loaders.Add(new LayoutLoader());
 		iORegister.Writers.Add(new LayoutWriter());
-		iORegister.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.None);
+		iORegister.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.Folder);
 		iORegister.UpdateSupportedFileTypes();
 		iORegister.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strLayoutDetailsFormat;
 		iORegister.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strLayoutUnknown;
@@ -144,7 +144,7 @@ public sealed partial class AECManager
 		IORegister iORegister2 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strProfileFileDescription);
 		iORegister2.Loaders.Add(new ProfileLoader());
 		iORegister2.Writers.Add(new ProfileWriter());
-		iORegister2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.None);
+		iORegister2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.Folder);
 		iORegister2.UpdateSupportedFileTypes();
 		iORegister2.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strProfileDetailsFormat;
 		iORegister2.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strProfileUnknown;
@@ -152,7 +152,7 @@ public sealed partial class AECManager
 		IORegister iORegister3 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strSolidFileDescription);
 		iORegister3.Loaders.Add(new SolidConstructionLoader());
 		iORegister3.Writers.Add(new SolidConstructionWriter());
-		iORegister3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathSolidConstructions", "Solids"), PathFlags.None);
+		iORegister3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathSolidConstructions", "Solids"), PathFlags.Folder);
 		iORegister3.UpdateSupportedFileTypes();
 		iORegister3.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strSolidDetailsFormat;
 		iORegister3.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strSolidUnknown;
@@ -160,8 +160,8 @@ public sealed partial class AECManager
 		IORegister iORegister4 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strOpeningConstructionFileDescription);
 		iORegister4.Loaders.Add(new ConstructionLoader());
 		iORegister4.Writers.Add(new ConstructionWriter());
-		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.None);
-		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.None);
+		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.Folder);
+		iORegister4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.Folder);
 		iORegister4.UpdateSupportedFileTypes();
 		iORegister4.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strOpeningConstructionDetailsFormat;
 		iORegister4.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strOpeningConstructionUnknown;
@@ -169,7 +169,7 @@ public sealed partial class AECManager
 		IORegister iORegister5 = new IORegister(Torvolio.CaltaRa.Resources.Strings.strBarArrangementFileDescription);
 		iORegister5.Loaders.Add(new BarArrangementLoader());
 		iORegister5.Writers.Add(new BarArrangementWriter());
-		iORegister5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.None);
+		iORegister5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.Folder);
 		iORegister5.UpdateSupportedFileTypes();
 		iORegister5.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strBarArrangementDetailsFormat;
 		iORegister5.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarArrangementUnknown;
@@ -180,7 +180,7 @@ public sealed partial class AECManager
 		IORegister iORegister6 = IOManager.IORegistry[CyFileType.Railings];
 		iORegister6.Loaders.Add(new RailingLoader());
 		iORegister6.Writers.Add(new RailingWriter());
-		iORegister6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.None);
+		iORegister6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.Folder);
 		iORegister6.UpdateSupportedFileTypes();
 		iORegister6.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strRailingDetailsFormat;
 		iORegister6.UnknownFormat = Torvolio.CaltaRa.Resources.Strings.strBarRailingUnknown;
@@ -188,7 +188,7 @@ public sealed partial class AECManager
 		IORegister iORegister7 = IOManager.IORegistry[CyFileType.Fences];
 		iORegister7.Loaders.Add(new FenceLoader());
 		iORegister7.Writers.Add(new FenceWriter());
-		iORegister7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.None);
+		iORegister7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.Folder);
 		iORegister7.UpdateSupportedFileTypes();
 		iORegister7.FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strFenceDetailsFormat;
 		// Fences use the same unknown-format text as railings.
@@ -199,7 +199,7 @@ public sealed partial class AECManager
 		iORegister8.Writers.Add(new SymbolWriter());
 		// Power symbols are looked up under the catalog path rather than the AEC path, in a folder
 		// named after the current UI culture.
-		iORegister8.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.None);
+		iORegister8.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.Folder);
 		// the power plan finds its symbols' files through the registers of these file types
 		foreach (CyFileType symbolFileType in new[] { CyFileType.SymbolFile, CyFileType.SymbolFile2D, CyFileType.V2DObject, CyFileType.Registered })
 			IOManager.IORegistry[symbolFileType].DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, Path.Combine(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), Path.Combine("Elektro", System.Windows.Forms.Application.CurrentCulture.Name)), PathFlags.None);
@@ -213,15 +213,15 @@ public sealed partial class AECManager
 		if (IOManager.IsInitialized)
 		{
 			AECCategory aECCategory = new AECCategory(AECCategoryType.DoorConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
-			aECCategory.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.None);
+			aECCategory.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoorConstructions", "DoorConstructions"), PathFlags.Folder);
 			aECCategory.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory);
 			AECCategory aECCategory2 = new AECCategory(AECCategoryType.Doors, CyFileType.DrawIdent);
-			aECCategory2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoors", "Doors"), PathFlags.None);
+			aECCategory2.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECDoors", "Doors"), PathFlags.Folder);
 			aECCategory2.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory2);
 			AECCategory aECCategory3 = new AECCategory(AECCategoryType.WindowConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomOpeningConstructionFileTypeID);
-			aECCategory3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.None);
+			aECCategory3.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindowConstructions", "WindowConstructions"), PathFlags.Folder);
 			aECCategory3.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory3);
 			// Only some categories are also registered as catalog folders. The key is each
@@ -229,37 +229,37 @@ public sealed partial class AECManager
 			// on that key.
 			Catalog.FileTypeCategoryFolders.Add(aECCategory3.DefaultPaths.GetDefaultPath(), aECCategory3);
 			AECCategory aECCategory4 = new AECCategory(AECCategoryType.Windows, CyFileType.DrawIdent);
-			aECCategory4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindows", "Windows"), PathFlags.None);
+			aECCategory4.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECWindows", "Windows"), PathFlags.Folder);
 			aECCategory4.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory4);
 			AECCategory aECCategory5 = new AECCategory(AECCategoryType.RoofWindows, CyFileType.DrawIdent);
-			aECCategory5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRoofWindows", "RoofWindows"), PathFlags.None);
+			aECCategory5.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRoofWindows", "RoofWindows"), PathFlags.Folder);
 			aECCategory5.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory5);
 			AECCategory aECCategory6 = new AECCategory(AECCategoryType.Layouts, CyFileType.Custom, AECManager.DocumentHandling.CustomLayoutFileTypeID);
-			aECCategory6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.None);
+			aECCategory6.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECLayouts", "Layouts"), PathFlags.Folder);
 			IOManager.IOCategories.Add(aECCategory6);
 			AECCategory aECCategory7 = new AECCategory(AECCategoryType.Profiles, CyFileType.Custom, AECManager.DocumentHandling.CustomProfileFileTypeID);
-			aECCategory7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.None);
+			aECCategory7.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECProfiles", "Profiles"), PathFlags.Folder);
 			IOManager.IOCategories.Add(aECCategory7);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory7.DefaultPaths.GetDefaultPath(), aECCategory7);
 			AECCategory aECCategory8 = new AECCategory(AECCategoryType.SolidConstructions, CyFileType.Custom, AECManager.DocumentHandling.CustomSolidConstructionFileTypeID);
 			// This uses a different config key than the one used for the solid registration above.
 			// The two share the same fallback value, "Solids", so they only point to different
 			// folders when the config overrides one of the keys.
-			aECCategory8.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolids", "Solids"), PathFlags.None);
+			aECCategory8.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolids", "Solids"), PathFlags.Folder);
 			IOManager.IOCategories.Add(aECCategory8);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory8.DefaultPaths.GetDefaultPath(), aECCategory8);
 			AECCategory aECCategory9 = new AECCategory(AECCategoryType.BarArrangement, CyFileType.Custom, AECManager.DocumentHandling.CustomBarArrangementFileTypeID);
-			aECCategory9.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.None);
+			aECCategory9.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECBars", "Bars"), PathFlags.Folder);
 			IOManager.IOCategories.Add(aECCategory9);
 			AECCategory aECCategory10 = new AECCategory(AECCategoryType.Railings, CyFileType.Custom, AECManager.DocumentHandling.CustomRailingFileTypeID);
-			aECCategory10.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.None);
+			aECCategory10.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECRailings", "Z-Railings"), PathFlags.Folder);
 			aECCategory10.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory10);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory10.DefaultPaths.GetDefaultPath(), aECCategory10);
 			AECCategory aECCategory11 = new AECCategory(AECCategoryType.Fences, CyFileType.Custom, AECManager.DocumentHandling.CustomFenceFileTypeID);
-			aECCategory11.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.None);
+			aECCategory11.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECFences", "Z-Fences"), PathFlags.Folder);
 			aECCategory11.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory11);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory11.DefaultPaths.GetDefaultPath(), aECCategory11);
@@ -267,33 +267,33 @@ public sealed partial class AECManager
 			// The value read for "Catalog-SubPathGraphics2D" is used here as the name of another
 			// config key, and "Elektro" is the fallback. This is not the same path that was built
 			// for the symbol registration above.
-			aECCategory12.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), "Elektro"), PathFlags.None);
+			aECCategory12.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue(GlobalConfig.GetExeConfigValue("Catalog-SubPathGraphics2D", "Elektro"), "Elektro"), PathFlags.Folder);
 			aECCategory12.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory12);
 			Catalog.FileTypeCategoryFolders.Add(aECCategory12.DefaultPaths.GetDefaultPath(), aECCategory12);
 			AECCategory aECCategory13 = new AECCategory(AECCategoryType.SolarPanels, CyFileType.DrawIdent);
-			aECCategory13.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.None);
+			aECCategory13.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.Folder);
 			aECCategory13.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory13);
 			// The object-group registry entry is refreshed before its category is created, and its
 			// details text is set right after the category is added.
 			IOManager.IORegistry[CyFileType.ObjectGroups].UpdateSupportedFileTypes();
 			AECCategory aECCategory14 = new AECCategory(AECCategoryType.ObjectGroups, CyFileType.MeshData, 11);
-			aECCategory14.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.None);
+			aECCategory14.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECObjectGroups", "ObjectGroups"), PathFlags.Folder);
 			IOManager.IOCategories.Add(aECCategory14);
 			IOManager.IORegistry[CyFileType.ObjectGroups].FileDetailsFormat = Torvolio.CaltaRa.Resources.Strings.strObjectGroupsPlural;
 			AECCategory aECCategory15 = new AECCategory(AECCategoryType.Blinds, CyFileType.DrawIdent);
 			// Blinds reuse the solar panel key and folder, so both categories share one default
 			// path.
-			aECCategory15.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.None);
+			aECCategory15.DefaultPaths.AddSplittedPath(GlobalConfig.AECPaths.GetDefaultPath(), GlobalConfig.GetExeConfigValue("Catalog-SubPathAECSolarPanels", "Solar"), PathFlags.Folder);
 			aECCategory15.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory15);
 			AECCategory aECCategory16 = new AECCategory(AECCategoryType.Fittings, CyFileType.DrawIdent);
-			aECCategory16.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathFittings", "Bauteile\\Fenster_Tueren\\Beschlaege"), PathFlags.None);
+			aECCategory16.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathFittings", "Bauteile\\Fenster_Tueren\\Beschlaege"), PathFlags.Folder);
 			aECCategory16.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory16);
 			AECCategory aECCategory17 = new AECCategory(AECCategoryType.Shutters, CyFileType.DrawIdent);
-			aECCategory17.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathShutters", "Bauteile\\Fenster_Tueren\\Jalousien"), PathFlags.None);
+			aECCategory17.DefaultPaths.AddSplittedPath(GlobalConfig.CatalogPath, GlobalConfig.GetExeConfigValue("Catalog-SubPathShutters", "Bauteile\\Fenster_Tueren\\Jalousien"), PathFlags.Folder);
 			aECCategory17.Flags = FileTypeCategoryFlags.ShowOnTheFly;
 			IOManager.IOCategories.Add(aECCategory17);
 			// Placing from the object-group category uses the specialized group tool. The lookup

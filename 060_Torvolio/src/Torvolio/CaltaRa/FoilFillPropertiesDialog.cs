@@ -583,7 +583,7 @@ namespace Torvolio.CaltaRa
     private void View2DControl_MouseWheel(object sender, MouseEventArgs e)
     {
       ((ViewMapGeo)this.viewMap).OnMouseWheel(sender, e);
-      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.ViewSettings, (IViewMap)this.viewMap);
+      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.VisibilitiesChanged, (IViewMap)this.viewMap);
     }
 
     private void View2DControl_Loaded(object sender, EventArgs e)

@@ -209,7 +209,7 @@ namespace Torvolio.CaltaRa
                 numStairArrowWidth.Value = viewAECProps.StairArrowWidth;
                 numStairArrowLength.Value = viewAECProps.StairArrowLength;
                 numStairCircleRadius.Value = viewAECProps.StairCircleRadius;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.NotEnableOK;
             }
 
 		    // Runs after both directions, so enabled states always match the checkboxes just

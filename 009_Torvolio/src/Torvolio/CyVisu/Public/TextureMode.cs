@@ -34,6 +34,10 @@ namespace Torvolio.CyVisu.Public
         // *******************************************************************
         // Planar, per face
 
-        PerPlanarFace
+        PerPlanarFace,
+
+        // named by the start wizard and the facade grid, each its own
+        Asymetric,
+        Y
     };
 }

@@ -202,7 +202,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                             this.chkCreateOpening.Checked = this.surfaceProperties.Contours[this.cboPolyType.SelectedIndex].Create;
                     }
 
-                    result = UpdateDialogDataResult.DialogUpdated;
+                    result = UpdateDialogDataResult.Loaded;
                 }
 
             }

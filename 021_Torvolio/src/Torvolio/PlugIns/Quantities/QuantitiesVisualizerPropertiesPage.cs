@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.Quantities
 				this.chkShowDissectedVolumes.Checked = quantitiesVisualizerProperties.ShowDissectedVolumes;
 				this.numDissectionThreshold.Value = quantitiesVisualizerProperties.VolumeDissectionThreshold;
 				this.numOutputThreshold.Value = quantitiesVisualizerProperties.VolumeOutputThreshold;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.Refreshed;
 			}
 			this.SetEnabled(quantitiesVisualizerProperties);
 			this.updatingDialogData = false;

@@ -173,7 +173,7 @@ namespace Torvolio.DalbeNia.FoilTransfer {
             else {
                 txtCopyFoil.Text = _dialogData.TargetFoil != null ? _dialogData.TargetFoil.Name : string.Empty;
                 chkOnlySelected.Checked = _dialogData.CopyOnlySelected;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.ManagementDataUpdated;
             }
 
             updatingDialogData = false;

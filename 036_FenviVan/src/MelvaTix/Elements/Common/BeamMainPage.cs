@@ -723,7 +723,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                     groupBox.Enabled = false;
                 }
 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.SetControlPropertyRecursively;
             }
             else
             {

@@ -143,7 +143,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 				{
 					chkManuel.Checked = FlagSet.AnyFlagsSet(prop.ManuelStatus, (int)ComponentManuelFlags.material);
 				}
-				res = UpdateDialogDataResult.DialogUpdated;
+				res = UpdateDialogDataResult.Redraw;
 			}
 			else
 			{

@@ -187,7 +187,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 					{
 					}
 
-					res = UpdateDialogDataResult.DialogUpdated;
+					res = UpdateDialogDataResult.eOk_updateView;
 				}
 				else
 				{

@@ -1649,7 +1649,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             get
             {
-                return AllowedReshapeViews.Plane;
+                return AllowedReshapeViews._3D_ONLY;
             }
             // The setter does nothing; reshaping is always limited to 3D.
             set

@@ -488,7 +488,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			else
 			{
 				// Von Werten in Dialog übertragen
-				res = UpdateDialogDataResult.DialogUpdated;
+				res = UpdateDialogDataResult.ValuesTransferred;
 			}
 			updatingDialogData = false;
 			return res;

@@ -547,7 +547,7 @@ namespace DortaRo.Common.Tools
     public class TorvolioToolRectOnPlane : TorvolioTool3dUniversal
     {
        public TorvolioToolRectOnPlane(Document doc, BFoil foil, String undoText, Cursor cursor)
-         : base(doc, foil, undoText, cursor, ExclusiveMode.Nestable, ToolPolygon.PolyType.Open)
+         : base(doc, foil, undoText, cursor, ExclusiveMode.NotExclusive, ToolPolygon.PolyType.Open)
        {
           restrictToWorkingPlane = false;
           referencePlane = null;

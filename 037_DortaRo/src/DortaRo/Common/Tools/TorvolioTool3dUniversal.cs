@@ -575,8 +575,8 @@ namespace DortaRo.Common.Tools
 
         public virtual void ShowCursorInAllViews()
         {
-            UpdateAllViews(ViewUpdateReason.ObjectManipulation);
-            UpdateAllViews(ViewUpdateReason.DrawCursor);
+            UpdateAllViews(ViewUpdateReason.DrawDynamicFast);
+            UpdateAllViews(ViewUpdateReason.UpdateCursor);
         }
         /// <summary>
         /// Kann in abgeleiteten Klassen den Cursorstil bei Tastendruck ändern

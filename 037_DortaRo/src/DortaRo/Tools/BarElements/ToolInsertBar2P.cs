@@ -47,7 +47,7 @@ namespace DortaRo.Tools.BarElements
         {
             // Views are refreshed before the tool is popped, so transient previews drawn by this
             // tool are redrawn away.
-            UpdateAllViews(ViewUpdateReason.ObjectManipulation);
+            UpdateAllViews(ViewUpdateReason.TransientOjectsChanged);
             //cancel tool
             document.ToolStack.Pop(Tool.Result.Abort);
         }

@@ -23,6 +23,15 @@ namespace Torvolio.PrilaZo.Configuration
         /// <summary>Settings of an object.</summary>
         Object,
         /// <summary>Settings of a document.</summary>
-        Document
+        Document,
+        // named by the parts' settings, each its own
+        ConfigCategoryTypeInvalid,
+        Core,
+        Defaults,
+        Objects,
+        ToolOptions,
+        TorvolioTool,
+        UNDEFINED,
+        UserClient
     }
 }

@@ -9,5 +9,7 @@ namespace Torvolio.PrilaZo.IO {
         None = 0,
         ReadOnly = 1,
         Network = 2,
+        // named by the building elements' path lists, its own
+        Folder = 4,
     }
 }

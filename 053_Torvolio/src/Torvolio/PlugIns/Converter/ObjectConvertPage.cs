@@ -193,7 +193,7 @@ namespace Torvolio.PlugIns.Converter
 				// file comes up unchecked, with no message.
 				chkWithDocument.Checked = IsDocumentValid(updateInterface: false);
 				edtDocument.Enabled = chkWithDocument.Checked;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DialogChanged;
 			}
 			else
 			{

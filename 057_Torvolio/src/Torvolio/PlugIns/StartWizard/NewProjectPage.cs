@@ -390,7 +390,7 @@ namespace Torvolio.PlugIns.StartWizard
                     this.chkHallConstruction.Checked = this.firstRoofData.IsHallConstruction;
                 }
 
-                retVal = UpdateDialogDataResult.DialogUpdated;
+                retVal = UpdateDialogDataResult.SuccessfulNotParent;
             }
 
             // Set in both directions so the custom editor always shows the stored scale.

@@ -462,7 +462,7 @@ namespace Torvolio.PlugIns.StartWizard
                 chkHallConstruction.Checked = loNewRoofData.IsHallConstruction;
 
                 // The readback direction returns UpdateRetry rather than UpdateOk.
-                lnResult = UpdateDialogDataResult.DialogUpdated;
+                lnResult = UpdateDialogDataResult.UpdateRetry;
 
                 #endregion readback
             }
@@ -997,7 +997,7 @@ namespace Torvolio.PlugIns.StartWizard
                             loStyleProps = null;
                             loBaseShape.UpdateVisuMaterials();
                             loBaseShape.RebuildSurfaces();
-                            FenviVan.MelvaTix.AECEventArgs loInsert = new FenviVan.MelvaTix.AECEventArgs(null, FenviVan.MelvaTix.eAECEventArgsDescription.eBeforeConstructGeometrie);
+                            FenviVan.MelvaTix.AECEventArgs loInsert = new FenviVan.MelvaTix.AECEventArgs(null, FenviVan.MelvaTix.eAECEventArgsDescription.ObjectCreated);
                             FenviVan.MelvaTix.AECEvents.FireOnInsertBaseObject(loBaseShape, loInsert);
                             loStyleProps = new RoofStyleProperties(((BaseRoofShape) loBaseShape).RoofProps as RoofStyleProperties);
                             // Only the sections actually produced by the built shape are kept, in
@@ -1289,7 +1289,7 @@ namespace Torvolio.PlugIns.StartWizard
                 loFaceList.AddFace();	
                 loFaceList.Parent = group;
                 loFaceList.RecalcNormals();
-                loFaceList.RecalcTexcoords(TextureMode.PerPlanarFace);
+                loFaceList.RecalcTexcoords(TextureMode.Asymetric);
                 Preview.InvalidateCaches();
             }
             catch (Exception e)

@@ -794,7 +794,7 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     BaseWall wall = (BaseWall)bo;
 
-                    WallIntersector.AddOneWall(wall, wall.Foil, IntersectionMode.Always, false, true, recentlyUpdatedIntersectionObjects);
+                    WallIntersector.AddOneWall(wall, wall.Foil, IntersectionMode.Normal, false, true, recentlyUpdatedIntersectionObjects);
                 }
 
                 foreach (IBaseObject bo in objects)

@@ -108,7 +108,7 @@ namespace Torvolio.CaltaRa.Controls
 				this.chkEndXFix.Checked   = targetData.Bar.FixEndPosX;
 				this.chkEndYFix.Checked   = targetData.Bar.FixEndPosY;
 				
-				res=UpdateDialogDataResult.DialogUpdated;
+				res=UpdateDialogDataResult.UpdatedControl;
 				
 			} else {
 				// Eingabecontrol => Daten:

@@ -481,7 +481,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public AllowedReshapeViews AllowedViews
         {
-            get { return AllowedReshapeViews.TopView; }
+            get { return AllowedReshapeViews.TopViewOnly; }
             set { }
         }
 

@@ -1928,7 +1928,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             get
             {
-                return AllowedReshapeViews.TopView;
+                return AllowedReshapeViews.Top;
             }
         }
         public bool ResizeAtOnce

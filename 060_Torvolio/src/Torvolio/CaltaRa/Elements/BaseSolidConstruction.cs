@@ -1208,7 +1208,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public virtual SnapOptions SnapOptions
         {
-            get { return SnapOptions.None; }
+            get { return SnapOptions.NoSnap; }
         }
 
         public Vector3List RestrictedDirs

@@ -692,7 +692,7 @@ namespace Torvolio.CaltaRa.Elements {
 
 		public AllowedReshapeViews AllowedViews {
 			get {
-				return AllowedReshapeViews.TopView;
+				return AllowedReshapeViews.PlanView;
 			}
 			set {
 			}
@@ -751,7 +751,7 @@ namespace Torvolio.CaltaRa.Elements {
 				// A cut plane is tested by which side holds the bounds rather than by the solid,
 				// since the plane has no finite volume.
 				if (subtractionPlane.EnclosesBounds(existSolidMin, existSolidMax)) {
-					return BoundsIntersectionType.Enclosure;
+					return BoundsIntersectionType.Enclose;
 				} else if (subtractionPlane.IntersectsBounds(existSolidMin, existSolidMax)) {
 					return BoundsIntersectionType.Intersection;
 				} else {
@@ -763,7 +763,7 @@ namespace Torvolio.CaltaRa.Elements {
 				return BoundsIntersectionType.None;
 			}
 			if (ownSolidBounds.EnclosesBounds(targetBounds)) {
-				return BoundsIntersectionType.Enclosure;
+				return BoundsIntersectionType.Enclose;
 			} else if (ownSolidBounds.IntersectsBounds(targetBounds)) {
 				return BoundsIntersectionType.Intersection;
 			}

@@ -853,7 +853,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public List<Type> IncludeSnapTypes => null;
 
-        public SnapOptions SnapOptions => SnapOptions.OnExtents;
+        public SnapOptions SnapOptions => SnapOptions.LINE;
 
         public Vector3List RestrictedDirs => null;
 

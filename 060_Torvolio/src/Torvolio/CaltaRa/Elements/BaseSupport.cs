@@ -578,7 +578,7 @@ namespace Torvolio.CaltaRa.Elements {
 
             get {
                 // The setter ignores its value, so reshaping is always limited to non-face views.
-                return AllowedReshapeViews.TopView;
+                return AllowedReshapeViews.NonFaceView;
             }
 
             // ReSharper disable ValueParameterNotUsed
@@ -739,7 +739,7 @@ namespace Torvolio.CaltaRa.Elements {
         /// </summary>
         public SnapOptions SnapOptions {
             get {
-                return SnapOptions.OnExtents;
+                return SnapOptions.Geometry;
             }
         }
 

@@ -1086,7 +1086,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             get
             {
-                return AllowedReshapeViews.Plane | AllowedReshapeViews.Plane;
+                return AllowedReshapeViews.Plane | AllowedReshapeViews.Space;
             }
             set
             {
@@ -1258,7 +1258,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             get
             {
-                return SnapOptions.OnExtents;
+                return SnapOptions.Geo;
             }
         }
 

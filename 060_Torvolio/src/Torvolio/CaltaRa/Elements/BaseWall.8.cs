@@ -630,7 +630,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     {
         get
         {
-            return AllowedReshapeViews.TopView;
+            return AllowedReshapeViews.Plan;
         }
         set
         {

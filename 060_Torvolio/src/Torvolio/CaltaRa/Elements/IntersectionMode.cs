@@ -31,5 +31,10 @@ namespace Torvolio.CaltaRa.Elements
         AdjustItselfOnly,
         // named by the ACP loader
         ClipToProfile,
+        // named by the wall tools, the start wizard and the ArCon import, each its own
+        CompleteWallLength,
+        Fillet,
+        Normal,
+        SingleIntersection,
     };
 }

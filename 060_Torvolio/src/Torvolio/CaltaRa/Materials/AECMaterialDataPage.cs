@@ -160,7 +160,7 @@ namespace Torvolio.CaltaRa.Materials
                 numShearModulus.Value = dialogData.ShearModulus;
                 numPoissonRatio.Value = dialogData.PoissonRatio;
                 numTemperatureStrainRatio.Value = dialogData.TemperatureStrainRatio;
-                retVal = UpdateDialogDataResult.DialogUpdated;
+                retVal = UpdateDialogDataResult.Set;
             }
             // The flag is cleared after both directions so that later user edits are processed
             // again.

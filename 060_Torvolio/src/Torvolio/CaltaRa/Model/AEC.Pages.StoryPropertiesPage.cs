@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Model
                     mEdit_FewDeckenGEDK.Value = data.CeilingHeightPreset;
                 }
                 mEdit_FewFormHeight.Value = data.PanelingThicknessPreset;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Write;
             }
             else
             {

@@ -61,7 +61,7 @@ namespace Torvolio.CaltaRa.Model
 			{
 				txtName.Text = roomProperties.ObjectName;
 				chkIsEnclosed.Checked = roomProperties.IsEnclosed;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DataTransferredToControls;
 			}
 			else
 			{

@@ -434,7 +434,7 @@ namespace Torvolio.CaltaRa.Model
                         actMap.ActiveFoil = _currentStory.CurrentFoil;
                         if (foilChanged)
                         {
-                            objectDocument.UpdateAllViews(ViewUpdateReason.ViewSettings, actMap);
+                            objectDocument.UpdateAllViews(ViewUpdateReason.ActiveFoilChanged, actMap);
                         }
                     }
                 }

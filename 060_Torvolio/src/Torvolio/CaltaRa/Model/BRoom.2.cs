@@ -413,7 +413,7 @@ namespace Torvolio.CaltaRa.Model
         txtNotice.Text = data.Notice; 
         // Loading the controls reports InProgress, not Success. Only the save path reports
         // Success.
-        result = UpdateDialogDataResult.DialogUpdated;
+        result = UpdateDialogDataResult.InProgress;
 
         // setup apartment controls
         if (!bHasApartments)

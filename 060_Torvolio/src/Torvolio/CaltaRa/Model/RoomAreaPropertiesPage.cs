@@ -236,7 +236,7 @@ namespace Torvolio.CaltaRa.Model
                 // throw.
                 this.cboBounds.SelectedIndex = (int)props.Bounds;
 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Inactive;
             }
             else
             {

@@ -113,7 +113,7 @@ namespace Torvolio.CaltaRa.Model
                 // current enum and properties.
                 this.comboListViewControl.Items.Clear();
                 AddComboListViewItems(props);
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Inactive;
             }
             else
             {

@@ -17,5 +17,8 @@ namespace Torvolio.CaltaRa.Model
 		FinishedFloorEvenWithoutRoom,
 		// named by the ACP loader
 		FloorLevel,
+		// named by the bearer cursor and the foil's level queries, each its own
+		BelowNext_NonStructural,
+		BottomLevel,
 	}
 }

@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa.Model
 					}
 					i++;
 				}
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.UpdatedControlPanel;
 			}
 			else
 			{	// Update the data

@@ -69,7 +69,7 @@ namespace Torvolio.CaltaRa.Model
 			if (!updateDialogData)
 			{	// Update the UI
 				this.numBaseHeight.Value = tp.BaseHeight;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.UpdatedControlPanel;
 			}
 			else
 			{	// Update the data

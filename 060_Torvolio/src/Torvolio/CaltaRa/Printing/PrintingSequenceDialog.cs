@@ -467,7 +467,7 @@ namespace Torvolio.CaltaRa.Printing
 		private void HandleKeyUp(object sender, KeyEventArgs e)
 		{
 			viewMap2D.ProcessDialogKey(e.KeyData);
-			viewMap2D.UpdateView(ViewUpdateReason.ViewSettings, viewMap);
+			viewMap2D.UpdateView(ViewUpdateReason.ViewManVisibility, viewMap);
 		}
 
 		/// <summary>

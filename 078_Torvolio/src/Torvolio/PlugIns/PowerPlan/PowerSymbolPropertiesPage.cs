@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 }
 
                 numPosZ.Value = symbolProperties.FixedPosition.z;
-                result = CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
+                result = CyGUI.Base.UpdateDialogDataResult.UpdateOnlyThisForm;
             }
             else
             {

@@ -40,7 +40,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 			cursor,
 			ExclusiveMode.Edit,
 			2,
-			RectType.Rectangle
+			RectType.Rectangular
 		)
 		{
 			// This tool can be applied to foil parts in general.

@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             else
             {
                 chkIsEnclosed.Checked = p.IsEnclosed;
-                updateResult = UpdateDialogDataResult.DialogUpdated;
+                updateResult = UpdateDialogDataResult.InControls;
             }
 
             // Reset on the success paths; nothing between setting and resetting the flag throws in

@@ -162,14 +162,14 @@ namespace Torvolio.PlugIns.Quantities.Export
 
             }
             else
-                return ExportError.NoData;
+                return ExportError.NoEnvironment;
 
 
             genericExportList = exportList;
             // Only a real export asks for a target file; cancelling that dialog stops before
             // anything is written.
             if (exportMode == ExportMode.Printer && !GetExportFile())
-                return ExportError.UserAborted;
+                return ExportError.CancelByUser;
 
             return base.Write(exportMode);
         }

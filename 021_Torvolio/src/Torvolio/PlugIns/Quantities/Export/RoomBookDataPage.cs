@@ -193,7 +193,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             }
             else
             {
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Initialized;
             }
 
             this.updatingDialogData = false;

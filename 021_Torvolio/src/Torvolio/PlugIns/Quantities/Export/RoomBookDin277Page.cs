@@ -193,7 +193,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             }
             else
             {
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.UpdatedDefaults;
                 cbShowArea.Checked = rbd.ShowArea;
                 cbShowVolume.Checked = rbd.ShowVolume;
 

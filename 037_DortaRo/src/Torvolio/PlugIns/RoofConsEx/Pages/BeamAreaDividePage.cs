@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				UpdateDialogDataResult result;
 				if (!updateDialogData)
 				{
-					result                              = UpdateDialogDataResult.DialogUpdated;
+					result                              = UpdateDialogDataResult.SetControls;
 					numDist1.Value                      = def.mStartPos;
 					numDist2.Value                      = def.mEndPos;
 					numFieldWidth.Value                 = def.Fieldbroad;

@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     this.numWidth.Value = (double)corrugatedSheetCladding.CntSegments * corrugatedSheetCladding.LedgeWidth;
                     this.numHightLedges.Value = corrugatedSheetCladding.LedgeHeight;
                     this.numWidthTop.Value = corrugatedSheetCladding.LedgeWidth;
-                    result = UpdateDialogDataResult.DialogUpdated;
+                    result = UpdateDialogDataResult.Load;
                 }
                 else
                 {

@@ -100,7 +100,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     this.txtLettering.Text = standingSeamData.Name;
                     this.numHightLedges.Value = standingSeamData.LedgeHeight;
                     this.numSegmentWidth.Value = standingSeamData.SegmentWidth;
-                    result = UpdateDialogDataResult.DialogUpdated;
+                    result = UpdateDialogDataResult.Load;
                 }
                 else
                 {

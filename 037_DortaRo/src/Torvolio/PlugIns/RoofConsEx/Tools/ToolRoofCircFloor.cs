@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
         BaseRoofShape roof = null;
         // A returned answer to this event means the extended plugin is present, so the extended
         // roof type is created.
-        AECEventArgs argsx = new AECEventArgs(null, eAECEventArgsDescription.eCheckRoofeditorPlugInExist);
+        AECEventArgs argsx = new AECEventArgs(null, eAECEventArgsDescription.CheckRoofConsExPlugin);
         AECEvents.FireOnInsertBaseObject(@"CreateAndInsertRoof.CheckRoofConsExPlugin", argsx);
         if (argsx.returnedData != null) {
           roof = new BaseRoofShapeEx(doc, story, poly3, props);

@@ -480,7 +480,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					numRefHeight.Value = data.BarArrangement.RefHeight;
 					numWidth.Value = data.BarArrangement.AreaWidth;
 					numHeight.Value = data.BarArrangement.AreaHeight;
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.DialogChanged;
 				}
 
 				barElementControl.BarArrangement = data.BarArrangement;

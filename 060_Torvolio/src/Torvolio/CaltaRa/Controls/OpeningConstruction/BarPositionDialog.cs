@@ -218,7 +218,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					// From data
 					this.numValue.Value = 
 						props.BarArrangement.DefaultProfile.Width;
-					return UpdateDialogDataResult.DialogUpdated;
+					return UpdateDialogDataResult.UpdatedDialog;
 				}
 			}
 			finally

@@ -11,5 +11,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
         FitAll,
         ResizeAll,
         ResizeNothing,
+        // named by the grid elements, its own
+        Width,
     }
 }

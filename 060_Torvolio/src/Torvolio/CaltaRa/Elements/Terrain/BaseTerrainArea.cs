@@ -118,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public virtual SnapOptions SnapOptions
 		{
-			get { return SnapOptions.None; }
+			get { return SnapOptions.NONE; }
 		}
 
 		public Vector3List RestrictedDirs

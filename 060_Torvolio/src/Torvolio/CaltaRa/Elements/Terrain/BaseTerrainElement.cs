@@ -269,7 +269,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			get
 			{
-				return AllowedReshapeViews.TopView;
+				return AllowedReshapeViews.VIEWS_25D;
 			}
 			set
 			{
@@ -412,7 +412,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public virtual SnapOptions SnapOptions
 		{
-			get { return SnapOptions.None; }
+			get { return SnapOptions.NONE; }
 		}
 
 		public Vector3List RestrictedDirs

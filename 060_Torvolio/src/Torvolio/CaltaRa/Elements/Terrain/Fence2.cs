@@ -1067,7 +1067,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public bool IsReshapeableNumeric => false;
 
-		public AllowedReshapeViews AllowedViews => AllowedReshapeViews.TopView;
+		public AllowedReshapeViews AllowedViews => AllowedReshapeViews.Top;
 
 		public bool ResizeAtOnce => false;
 	}

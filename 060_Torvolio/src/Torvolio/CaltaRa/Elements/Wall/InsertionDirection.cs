@@ -7,6 +7,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
 	{
 		OutSide,
 		Inside,
-		Cursor
+		Cursor,
+		// named by the door and window tools, each its own
+		Along,
+		Nearest,
+		right
 	}
 }

@@ -35,7 +35,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// <param name="foil">Foil</param>
         /// <param name="undoText">Undo text</param>
         public MultiWallPlaneTool(Document doc, BFoil foil,string undoText)
-            : base(doc, foil, undoText,null, ExclusiveMode.Nestable)
+            : base(doc, foil, undoText,null, ExclusiveMode.Without)
         {
             wallSideData = new List<WallSideData>();
             this.cursor = new MultiWallPlaneCursor(this);

@@ -431,7 +431,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				// This object uses (poly) as 3D geometry, but must show as a 2-dim object
 				// in top view and section. Therefore AllowedViews is explicitly set to 
 				// TOP_VIEW_ONLY.
-				return AllowedReshapeViews.TopView;
+				return AllowedReshapeViews.TOP_VIEW_ONLY;
 			}
 			set
 			{

@@ -22,14 +22,14 @@ namespace Torvolio.PlugIns.QuantitySurvey.Export
             var reportDataFacades = this.Props as QuantitySurveyReportDataSingleFacade;
             if (reportDataFacades == null)
             {
-                return ExportError.NoData;
+                return ExportError.InvalidProperties;
             }
 
             // In export (printer) mode with PrintDoc set, the export file must be resolved first, or the
             // write stops with an error.
             if (reportDataFacades.PrintDoc && exportMode == ExportMode.Printer && !this.GetExportFile())
             {
-                return ExportError.UserAborted;
+                return ExportError.ExportFileNotExisting;
             }
 
             // PrintDoc is cleared before writing, so a repeated write skips the export-file

@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
             }
             else
             {
-                retVal = UpdateDialogDataResult.DialogUpdated;
+                retVal = UpdateDialogDataResult.DataSuccessfullyRetrieved;
             }
             this.updatingDialogData = false;
             return retVal;

@@ -519,7 +519,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             fieldNode.AddPolygons(polyList3);
 
             ((ISceneNode)fieldNode).Selectable = (true);
-            ((ISceneNode)fieldNode).RecalcTexcoords(TextureMode.PerPlanarFace);
+            ((ISceneNode)fieldNode).RecalcTexcoords(TextureMode.Y);
             ((ISceneNode)fieldNode).ApplyTransformToGeometry();
             return fieldNode;
         }
