@@ -413,7 +413,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             get
             {
-                return ToolSnapOptions.None;
+                return ToolSnapOptions.none;
             }
         }
         #endregion

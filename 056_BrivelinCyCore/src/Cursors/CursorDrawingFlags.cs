@@ -12,5 +12,7 @@ namespace Torvolio.CyCore.Cursors
 		DrawCursor3D = 1 << 0,
 		DrawCrosswire3D = 1 << 1,
 		FillFaces3D = 1 << 2,
+		// named by the solar plants' grid cursor, its own
+		Nothing = 1 << 3,
 	}
 }

@@ -14,6 +14,8 @@ namespace Torvolio.CyCore.Tools
 		/// <summary>the snap source is snapped along the tool's restricted direction only</summary>
 		RestrictedDirections = 2,
 		/// <summary>the snap source is snapped as the tool's snap settings say by default</summary>
-		Default = 3
+		Default = 3,
+		// named by the window tool, its own
+		none = 4
 	}
 }

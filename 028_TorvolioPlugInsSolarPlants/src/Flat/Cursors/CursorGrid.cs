@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors
 			}
 			else
 			{
-				drawFlags = CursorDrawingFlags.None;
+				drawFlags = CursorDrawingFlags.Nothing;
 			}
 		}
 		#endregion

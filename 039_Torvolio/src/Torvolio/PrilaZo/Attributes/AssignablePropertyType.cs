@@ -120,6 +120,8 @@ namespace Torvolio.PrilaZo.Attributes
         Visualization,
         Workflow,
         edit,
+        // named by the door properties, its own
+        Transform3D,
         // the same attribute: 060_Torvolio/src/Torvolio/CaltaRa/Elements/BaseGridColumnElement.cs gives its Props
         // Object1 where its twin 060_Torvolio/src/Brivelin/CyAEC/Elements/BaseGridColumnElement.cs gives VisibleInOwningDocument
         Object1 = VisibleInOwningDocument

@@ -476,7 +476,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
         return AECMaterial.Default;
       }
     }
-    [AssignableProperty(typeof(ResourceHelper), "strFrameTexTransform", AssignablePropertyType.TextureTransform)]
+    [AssignableProperty(typeof(ResourceHelper), "strFrameTexTransform", AssignablePropertyType.Transform3D)]
     public Transform3D FrameTexTransform
     {
       get
