@@ -194,7 +194,6 @@ namespace Torvolio.CyGUI.Base
 		Inactive,
 		InControls,
 		InitFromData,
-		Initialized,
 		InProgress,
 		Load,
 		LoadDataToUI,
@@ -231,7 +230,6 @@ namespace Torvolio.CyGUI.Base
 		UpdatedControl,
 		UpdatedControlPanel,
 		UpdatedDefaults,
-		UpdatedDialog,
 		UpdateDialogDataSetPageControls,
 		UpdateFromSource,
 		UpdateOnlyThisForm,
@@ -248,5 +246,11 @@ namespace Torvolio.CyGUI.Base
 		// 060_Torvolio/src/Brivelin/CyAEC/Elements/Wiring/WirePropertiesPage.cs answers UpdateDialog where its twin
 		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/Wiring/WirePropertiesPage.cs answers DialogUpdated, after filling the controls
 		UpdateDialog = DialogUpdated,
+		// 060_Torvolio/src/Torvolio/CaltaRa/Controls/OpeningConstruction/BarPositionDialog.cs answers UpdatedDialog where its twin
+		// 060_Torvolio/src/Brivelin/CyAEC/Controls/OpeningConstruction/BarPositionDialog.cs answers UpdateDialog
+		UpdatedDialog = UpdateDialog,
+		// 021_Torvolio/src/Torvolio/PlugIns/Quantities/Export/RoomBookDataPage.cs answers Initialized where its twin
+		// 021_Torvolio/src/Brivelin/PlugIns/Quantities/Export/RoomBookDataPage.cs answers InControls
+		Initialized = InControls,
 	}
 }
