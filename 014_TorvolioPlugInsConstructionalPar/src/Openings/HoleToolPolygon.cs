@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// is constructed with HoleType.Ceiling whatever holeType is.
 			if (_propsList.Count == 0)
 			{
-				Logging.Log(this, "HoleToolPolygon", "No base properties registered!", LoggingType.Information);
+				Logging.Log(this, "HoleToolPolygon", "No base properties registered!", LoggingType.Info);
 				_propsList.Add(new Torvolio.CaltaRa.Elements.Openings.BaseHoleProperties(HoleType.Ceiling));
 			}
 			_insertionObject = null;
@@ -245,7 +245,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// </summary>
 		public HoleToolRectangle(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode,
 			HoleType holeType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Rectangle2Point)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 2, RectType.Edge)
 		{
 			restrictToWorkingPlane = false;
 			_holeType = holeType;
@@ -265,7 +265,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// As in the polygon tool, the added default uses HoleType.Ceiling.
 			if (_propsList.Count == 0)
 			{
-				Logging.Log(this, "HoleToolRectangle", "No base properties registered!", LoggingType.Information);
+				Logging.Log(this, "HoleToolRectangle", "No base properties registered!", LoggingType.Info);
 				_propsList.Add(new Torvolio.CaltaRa.Elements.Openings.BaseHoleProperties(HoleType.Ceiling));
 			}
 			_insertionObject = null;

@@ -62,6 +62,18 @@ namespace Torvolio.CyCore.Tools
 			ActiveToolExclusive,
 			// named by the surface editor
 			Edit,
+			// named by the plug-ins' tools, each its own (the tool stack aborts only Exclusive tools)
+			ConstraintsAndSnap,
+			DoNotKillFormerTool,
+			emNone,
+			implicitActivation,
+			MapOnly,
+			NoExclusivity,
+			None,
+			NonExclusive,
+			NotExclusive,
+			Off,
+			Without,
 		}
 
 		/// <summary>
@@ -566,7 +578,7 @@ namespace Torvolio.CyCore.Tools
 			{
 				// Errors are logged and the tool goes on, so a failing key handler never ends the
 				// tool.
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -620,7 +632,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -672,7 +684,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -696,7 +708,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -839,7 +851,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -862,7 +874,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -898,7 +910,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -916,7 +928,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -935,7 +947,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -977,7 +989,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -996,7 +1008,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1016,7 +1028,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1036,7 +1048,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1056,7 +1068,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1076,7 +1088,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1113,7 +1125,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1132,7 +1144,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1159,7 +1171,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch(Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.Error);
+				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1204,7 +1216,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 				return Result.GoOn;
 			}
 		}
@@ -1254,7 +1266,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1325,7 +1337,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1399,7 +1411,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1443,7 +1455,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1486,7 +1498,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(this, exc.StackTrace, LoggingType.Error);
+				Logging.Log(this, exc.StackTrace, LoggingType.ERR);
 			}
 		}
 
@@ -1640,7 +1652,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.Error);
+				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
 				return 0;
 			}
 		}
@@ -1698,7 +1710,7 @@ namespace Torvolio.CyCore.Tools
 			}
 			catch (Exception exc)
 			{
-				Logging.Log(null, exc.StackTrace, LoggingType.Error);
+				Logging.Log(null, exc.StackTrace, LoggingType.ERR);
 				return null;
 			}
 		}

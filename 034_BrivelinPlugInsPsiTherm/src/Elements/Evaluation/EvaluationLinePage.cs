@@ -173,7 +173,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					numericEditor7.Value = evaluationLineProperties.TextHeight2;
 					numericEditor5.Value = evaluationLineProperties.TextHeight3;
 
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.DialogOnlyChanged;
 				}
 				else
 				{
@@ -218,7 +218,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, ex.StackTrace, LoggingType.Error);
+				Logging.Log(this, ex.StackTrace, LoggingType.System);
 				return UpdateDialogDataResult.NoOperation;
 			}
 		}

@@ -169,15 +169,15 @@ namespace Torvolio.CaltaRa.Model
         {
             switch (nameCase)
             {
-            case Torvolio.CyGUI.Base.TypeNameCase.Singular:
+            case Torvolio.CyGUI.Base.TypeNameCase.SINGULAR:
                 {
                     return ResourceHelper.GetString("strBuildingSingular");
                 }
-            case Torvolio.CyGUI.Base.TypeNameCase.Plural:
+            case Torvolio.CyGUI.Base.TypeNameCase.PLURAL:
                 {
                     return ResourceHelper.GetString("strBuildingPlural");
                 }
-            case Torvolio.CyGUI.Base.TypeNameCase.Genitive:
+            case Torvolio.CyGUI.Base.TypeNameCase.GENITIVE:
                 {
                     return ResourceHelper.GetString("strBuildingGenitive");
                 }
@@ -258,7 +258,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 Logging.Log(this, "OnReconstructReferences",
                     "No stories in this building!",
-                    LoggingType.Debug);
+                    LoggingType.DEBUG);
             }
             else if (_currentStoryGuid == Guid.Empty)
             {
@@ -434,7 +434,7 @@ namespace Torvolio.CaltaRa.Model
                         actMap.ActiveFoil = _currentStory.CurrentFoil;
                         if (foilChanged)
                         {
-                            objectDocument.UpdateAllViews(ViewUpdateReason.ViewSettings, actMap);
+                            objectDocument.UpdateAllViews(ViewUpdateReason.ActiveFoilChanged, actMap);
                         }
                     }
                 }
@@ -1334,7 +1334,7 @@ namespace Torvolio.CaltaRa.Model
             }
             catch (Exception ex)
             {
-                Logging.Log(this, "AddStory", ex.Message, LoggingType.Error);
+                Logging.Log(this, "AddStory", ex.Message, LoggingType.ERROR);
                 // Try to fix an broken _building...
                 BaseObjectCollList deleteList = new BaseObjectCollList();
                 foreach (IBaseObject baseObj in newStory.Foils.BaseObjectList)

@@ -329,9 +329,9 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Singular: return ResourceHelper.GetString("strWireSingular");
-				case TypeNameCase.Plural: return ResourceHelper.GetString("strWirePlural");
-				case TypeNameCase.Genitive: return ResourceHelper.GetString("strWireGenitive");
+				case TypeNameCase.SINGULAR: return ResourceHelper.GetString("strWireSingular");
+				case TypeNameCase.PLURAL: return ResourceHelper.GetString("strWirePlural");
+				case TypeNameCase.GENITIVE: return ResourceHelper.GetString("strWireGenitive");
 				default: return base.GetTypeName(nameCase);
 			}
 		}
@@ -431,7 +431,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				// This object uses (poly) as 3D geometry, but must show as a 2-dim object
 				// in top view and section. Therefore AllowedViews is explicitly set to 
 				// TOP_VIEW_ONLY.
-				return AllowedReshapeViews.TopView;
+				return AllowedReshapeViews.TOP_VIEW_ONLY;
 			}
 			set
 			{
