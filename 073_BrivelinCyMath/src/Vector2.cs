@@ -333,11 +333,13 @@ namespace Torvolio.CyMath
     }
 
     /// <summary>
-    /// Copy turned by +90 degrees (counter clockwise, to the left).
+    /// Turns the vector by +90 degrees (counter clockwise, to the left).
     /// </summary>
-    public Vector2 Perpendicular()
+    public void Perpendicular()
     {
-      return new Vector2(-y, x);
+      double t = x;
+      x = -y;
+      y = t;
     }
 
     /// <summary>

@@ -236,5 +236,40 @@ namespace Torvolio.PlugIns.ConstructionalParts.Tests
                 }
             });
         }
+
+        /// <summary>"Mirror building" of the building category: two points give the mirror axis; the building's walls
+        /// then lie mirrored about it, their outlines in the plan too.</summary>
+        [Fact]
+        public void MirrorBuildingMirrorsTheWallsAboutTheAxis()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocument(window);
+                ViewMan2D plan = (ViewMan2D)view.ViewMap.ViewMan;
+                ClickPlugInTool(window, view, "WallOuter", "WallHow1");
+                foreach (Vector3 corner in new[] { new Vector3(0, 0, 0), new Vector3(6, 0, 0), new Vector3(6, 4, 0), new Vector3(0, 4, 0), new Vector3(0, 0, 0) })
+                    ProgramWindow.Point(corner.x, corner.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                List<BaseWall> walls = Inserted<BaseWall>(view);
+                Func<Vector3, Vector3> mirrored = p => new Vector3(20 - p.x, p.y, p.z);
+                List<Vector3[]> expected = walls.Select(w => new[] { mirrored(w.CenterLine.p1), mirrored(w.CenterLine.p2),
+                    mirrored(new Vector3(w.GetPoly2D(plan).GetCenter())) }).ToList();
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                PopupMenuTool categories = (PopupMenuTool)bars.Toolbars["Modification"].Tools["ModificationCategories"];
+                ((StateButtonTool)categories.Tools.Cast<ToolBase>().Single(t => t.SharedProps.Caption == "Edit building tool name")).Checked = true;
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("EditBuildingHow2").ToString());
+                ProgramWindow.Point(10, 0);
+                ProgramWindow.Point(10, 5);
+
+                Assert.Equal(4, Inserted<BaseWall>(view).Count);
+                for (int i = 0; i < 4; i++)
+                {
+                    AssertNear(expected[i][0], walls[i].CenterLine.p1);
+                    AssertNear(expected[i][1], walls[i].CenterLine.p2);
+                    AssertNear(expected[i][2], new Vector3(walls[i].GetPoly2D(plan).GetCenter()));
+                }
+            });
+        }
     }
 }

@@ -52,7 +52,7 @@ namespace Torvolio.CyCore.Graphics2D
 			if (Util.NearZero(lastLength))
 				return null;
 			lastDir = lastDir / lastLength;
-			Vector2 lastNormal = lastDir.Perpendicular();
+			Vector2 lastNormal = lastDir.Perpendiculared();
 
 			double w = props.Width / 2.0;
 			double hw = props.WidthArrowHead / 2.0;
@@ -68,7 +68,7 @@ namespace Torvolio.CyCore.Graphics2D
 				if (!Util.NearZero(firstDir.Length))
 				{
 					firstDir = firstDir / firstDir.Length;
-					Vector2 firstNormal = firstDir.Perpendicular();
+					Vector2 firstNormal = firstDir.Perpendiculared();
 					left.Add(start + firstNormal * w);
 					right.Add(start - firstNormal * w);
 					// mitre joint at the bend: the offset edges of both legs meet there

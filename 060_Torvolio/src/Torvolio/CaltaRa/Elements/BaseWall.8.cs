@@ -156,6 +156,10 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
     {
         base.Mirror(center, axis, createUndoEntry);
+        // The center line is mirrored with the wall's placement (axis is the mirror plane's normal).
+        centerLine.Transform(Matrix4.Mirror(new Plane(axis, center)));
+        direction = centerLine.p2 - centerLine.p1;
+        direction.Normalize();
         WallSide wallSide;
         Line2 l2D = new(centerLine);
         // For each opening, the side is chosen by testing its insertion point against the center
