@@ -104,6 +104,28 @@ namespace Torvolio.CyCatalog.Tests
             });
         }
 
+        /// <summary>The shipped object group (2D lines only), double-clicked in its tab, opens its info page with
+        /// its name and file.</summary>
+        [Fact]
+        public void AnObjectGroupsInfoPageShowsItsData()
+        {
+            ProgramWindow.Run(window =>
+            {
+                CatalogListView list = ShowCategory(window, "ObjectGroups");
+                list.CurrentPath = Path.Combine(Root, "ObjectGroups", "Basics");
+                CatalogListViewItem group = list.Items.Cast<CatalogListViewItem>().Single(item => !item.IsDirUp && !item.IsDir && Path.GetFileName(item.FileName) == "Square.cyo");
+                group.Selected = true;
+                Control[] page = null;
+                ProgramWindow.Answering(form =>
+                {
+                    page = ProgramWindow.AllControls(form).ToArray();
+                    return (Button)form.CancelButton;
+                }, () => typeof(Control).GetMethod("OnDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(list, new object[] { EventArgs.Empty }));
+                Assert.Equal(group.Text, page.Single(c => c.Name == "lblProductValue").Text);
+                Assert.Equal(group.FileName, page.Single(c => c.Name == "lblPathValue").Text);
+            });
+        }
+
         /// <summary>A file of no kind the plan takes is refused: the drag over the plan shows no drop, and nothing
         /// is started or added.</summary>
         [Fact]

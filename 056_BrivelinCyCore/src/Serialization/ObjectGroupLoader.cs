@@ -135,13 +135,13 @@ namespace Torvolio.CyCore.Serialization
 
 		/// <summary>
 		/// The scene node the remaining chunks of the file describe, read by the CYG object loader;
-		/// null when the file holds no geometry.
+		/// an empty group node when the file holds no geometry (a group of 2D objects only).
 		/// </summary>
 		private static ISceneNode LoadSceneNode(TorvolioFile file)
 		{
 			if (file.LocateChunk(TorvolioChunkIDs.CYG_CHUNK_ID_GEOHEAD) == null)
 			{
-				return null;
+				return SceneManager.CreateGroupNode();
 			}
 
 			using (MemoryStream stream = new MemoryStream())
