@@ -113,5 +113,36 @@ namespace Torvolio.PlugIns.SurfaceEditor.Tests
                 Assert.Empty(SurfaceAreas(plan.Document));
             });
         }
+
+        /// <summary>The surface dialog's size fields are whole numbers without a unit (their value type Integer):
+        /// the 5 x 2 m rectangle's area shows as 10, with no area unit at it, and so does its height field.</summary>
+        [Fact]
+        public void TheSurfaceDialogsIntegerFieldsShowNoUnit()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D plan = StartTool(window, "SurfaceRectangleToolClick");
+                Pick(plan, 0, 0);
+                Pick(plan, 1, 1);
+                string[] area = null, height = null;
+                ProgramWindow.Answering(form =>
+                {
+                    area = Shown(form, "numArea");
+                    height = Shown(form, "numHeight");
+                    return ProgramWindow.AllControls(form).OfType<System.Windows.Forms.Button>().First(b => b.Text == "Cancel");
+                }, () => Pick(plan, 6, 3));
+
+                Assert.Equal(new[] { "10", "-" }, area);
+                Assert.Equal("-", height[1]);
+            });
+        }
+
+        /// <summary>The text and the unit a numeric field of a dialog shows.</summary>
+        static string[] Shown(System.Windows.Forms.Form form, string field)
+        {
+            var editor = ProgramWindow.AllControls(form).Single(c => c.Name == field);
+            return new[] { ProgramWindow.AllControls(editor).OfType<System.Windows.Forms.TextBox>().Single().Text,
+                ProgramWindow.AllControls(editor).Single(c => c.Name == "lblUnit").Text };
+        }
     }
 }

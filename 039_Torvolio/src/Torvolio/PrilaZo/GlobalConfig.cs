@@ -1060,12 +1060,20 @@ namespace Torvolio.PrilaZo
                             break;
                         case UnitType.Common:
                         case UnitType.None:
+                        case UnitType.Integer:
                             desc = new UnitDescription(0, "None", "-", 1d, 0);
                             break;
                         case UnitType.Length:
                         case UnitType.Metric:
                         case UnitType.WORLD_UNIT_LENGTH:
                         case UnitType.utLength:
+                        case UnitType.Measure:
+                            desc = new UnitDescription(0, "Meter", "m", 1d, 3);
+                            break;
+                        case UnitType.MilliMeter:
+                            // lengths in metres, presented in millimetres
+                            m_Units[(int)unitType].Descriptions.Add(new UnitDescription(1, "Millimeter", "mm", 1000d, 1));
+                            m_Units[(int)unitType].SetPresentationDescription((byte)1);
                             desc = new UnitDescription(0, "Meter", "m", 1d, 3);
                             break;
                         case UnitType.Percentage:
@@ -1118,6 +1126,9 @@ namespace Torvolio.PrilaZo
                             break;
                         case UnitType.Energy:
                             desc = new UnitDescription(0, "WattHour", "Wh", 1d, 2);
+                            break;
+                        case UnitType.KWhPerKWp:
+                            desc = new UnitDescription(0, "kWh/kWp", "kWh/kWp", 1d, 0);
                             break;
                         case UnitType.Unknown:
                         default:

@@ -38,6 +38,11 @@ namespace Torvolio.PrilaZo {
 		utVolume = 26,
 		// the names of the terrain's excavation volumes page (050)
 		eUTSize2 = 27,
-		eUTSize3 = 28
+		eUTSize3 = 28,
+		// the units of the numeric editors' value types of the same names (NumericValueType)
+		KWhPerKWp = 29,
+		MilliMeter = 30,
+		Measure = 31,
+		Integer = 32
 	}
 }

@@ -89,13 +89,15 @@ namespace Torvolio.CyGUI.Controls
 		PeakPower,
 		Currency,
 		Energy,
+		// GlobalConfig.Units is indexed by the value (NumericEditor): the members below take the values of their
+		// own units in UnitType
 		/// <summary>Specific yield: energy per installed peak power (kWh/kWp).</summary>
-		KWhPerKWp,
-		MilliMeter,
+		KWhPerKWp = 29,
+		MilliMeter = 30,
 		// named by the ACP loader
-		Measure,
+		Measure = 31,
 		// named by the surface editor
-		Integer,
+		Integer = 32,
 	}
 
 	internal enum ShellItemType
