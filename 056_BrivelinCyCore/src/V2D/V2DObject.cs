@@ -520,13 +520,15 @@ namespace Torvolio.CyCore.V2D
 		/// <value><c>true</c> if selectable; otherwise, <c>false</c>.</value>
 		public virtual bool Selectable
 		{
-			get { return (behaviorFlags & V2DObjectBehaviorFlags.Selectable) != 0; }
+			// IsSelectable and CanBeSelected are the names under which roof tiles, the quantity survey's roof areas
+			// and window constructions set it.
+			get { return (behaviorFlags & (V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.IsSelectable | V2DObjectBehaviorFlags.CanBeSelected)) != 0; }
 			set 
 			{
 				if (value)
 					behaviorFlags |= V2DObjectBehaviorFlags.Selectable;
 				else
-					behaviorFlags &= ~V2DObjectBehaviorFlags.Selectable;
+					behaviorFlags &= ~(V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.IsSelectable | V2DObjectBehaviorFlags.CanBeSelected);
 			}
 		}
 

@@ -25,9 +25,8 @@ namespace Torvolio.CyCore.V2D
 		AddToTopView = 1L << 13,
 		Angulable = 1L << 14,
 		CAN_MOVE = 1L << 15,
-		// CanBeSelected, IsSelectable and SelectAllowed stand for Selectable: every bit of the flags word is named
-		// by a built file, and no reader of the plan view picks by the selectable bit.
-		CanBeSelected = Selectable,
+		// Own bits, read with Selectable by V2DObject.Selectable.
+		CanBeSelected = 1L << 27,
 		CantMove = 1L << 17,
 		CantRotPtM = 1L << 18,
 		ComputeClosestPoint = 1L << 19,
@@ -38,13 +37,13 @@ namespace Torvolio.CyCore.V2D
 		FIXED_LINETYPE = 1L << 24,
 		FIXED_LINEWIDTH = 1L << 25,
 		FOREGROUND = 1L << 26,
-		Fixed = 1L << 27,
 		HARD = 1L << 28,
 		HighlightableByDrawingLayer = 1L << 29,
 		IgnoreInsertion = 1L << 30,
 		IsEnabled = 1L << 31,
 		IsRender = 1L << 32,
-		IsSelectable = Selectable,
+		// own bit (see CanBeSelected)
+		IsSelectable = 1L << 50,
 		LayerChangable = 1L << 34,
 		Measureable = 1L << 35,
 		Modifiable = 1L << 36,
@@ -64,9 +63,13 @@ namespace Torvolio.CyCore.V2D
 		Printable = 1L << 47,
 		ReplaceableObject = 1L << 48,
 		RequiresZBuffer = 1L << 49,
-		ReshapeHandlesVisible = 1L << 50,
+		// 060_Torvolio/src/Brivelin/CyAEC/Elements/Layer/BaseLayoutProperties.cs:382 draws the layer preview's
+		// separators with ReshapeHandlesVisible | VertexHandlesVisible where its Torvolio copy
+		// (Torvolio/CaltaRa/Elements/Layer/CaltaRa.cs:503) names Modifiable | UserEditable.
+		ReshapeHandlesVisible = Modifiable,
 		STATIC = 1L << 51,
 		ScaleDisabled = 1L << 52,
+		// SelectAllowed stands for Selectable: every bit of the flags word is named by a built file.
 		SelectAllowed = Selectable,
 		SelectByHatch = 1L << 54,
 		SelectableByDrawingLayer = 1L << 55,

@@ -397,7 +397,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 				// Falls back to the default line style when the sheet has no own line properties.
 				LineProperties lineProps = sheetProps.LineProps ?? LineProperties.Default;
 
-				V2DObjectBehaviorFlags viewBehaviorFlags = V2DObjectBehaviorFlags.Visible|V2DObjectBehaviorFlags.Fixed;
+				V2DObjectBehaviorFlags viewBehaviorFlags = V2DObjectBehaviorFlags.Visible|V2DObjectBehaviorFlags.None;
 
 				// The border is the sheet size times the scale, anchored at the origin. For
 				// example, a 420 x 297 sheet at scale 2 gives corners (0,0), (840,0), (840,594)

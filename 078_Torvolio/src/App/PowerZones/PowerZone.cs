@@ -57,7 +57,7 @@ namespace App.PowerZones
             fp.FillStyle = FillStyle.Solid;
             fp.FillColor = System.Drawing.Color.Green;
             fp.Transparency = 0.7;
-            poly = new V2DPolygon(pl, fp, LineProperties.Empty, V2DObjectBehaviorFlags.Fixed);
+            poly = new V2DPolygon(pl, fp, LineProperties.Empty, V2DObjectBehaviorFlags.None);
         }
 
         internal List<PowerSymbolType> Items { get; private set; } = new List<PowerSymbolType>();

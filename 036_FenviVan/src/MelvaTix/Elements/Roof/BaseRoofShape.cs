@@ -2131,7 +2131,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 {
                                     viewMan.InsertPoly3Ex(this, new Poly3Ex(roofSurface),
                                         new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Visible |
-                                        V2DObjectBehaviorFlags.ReshapeHandlesVisible | V2DObjectBehaviorFlags.Selectable);
+                                        V2DObjectBehaviorFlags.Modifiable | V2DObjectBehaviorFlags.Selectable);
 
                                     if (roofSurface.Holes != null)
                                     {
@@ -2143,7 +2143,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                                 if (block != null && block.IsFromDormer == true)
                                                     viewMan.InsertPoly3Ex(this, new Poly3Ex(holePly),
                                                         new LineProperties(), new HatchFillProperties(), V2DObjectBehaviorFlags.Visible |
-                                                        V2DObjectBehaviorFlags.ReshapeHandlesVisible | V2DObjectBehaviorFlags.Selectable);
+                                                        V2DObjectBehaviorFlags.Modifiable | V2DObjectBehaviorFlags.Selectable);
                                             }
                                         }
                                     }

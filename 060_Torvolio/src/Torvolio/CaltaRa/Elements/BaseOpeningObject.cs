@@ -175,7 +175,7 @@ namespace Torvolio.CaltaRa.Elements
                     // above are still drawn.
                     if (mesh == null || mesh.WorldBounds.Empty)
                         break;
-                var mobj = new V2DMeshObject(mesh, mesh.GetWorldPosition(), mT2D2Local, props.TopViewLineProps, V2DObjectBehaviorFlags.Fixed | V2DObjectBehaviorFlags.SmoothScaling, viewMan.RepresentationFlags);
+                var mobj = new V2DMeshObject(mesh, mesh.GetWorldPosition(), mT2D2Local, props.TopViewLineProps, V2DObjectBehaviorFlags.None | V2DObjectBehaviorFlags.SmoothScaling, viewMan.RepresentationFlags);
                     viewMan.InsertV2DObject(this, mobj);
                     break;
                 
@@ -202,7 +202,7 @@ namespace Torvolio.CaltaRa.Elements
             {
                 (viewMan as ViewManSection).InsertMeshObject(this, GetVisualizationObject(), props.SectionLineProps, 
                     HatchFillProperties.Empty, 
-                    V2DObjectBehaviorFlags.Fixed | V2DObjectBehaviorFlags.SmoothScaling | V2DObjectBehaviorFlags.Angulable);
+                    V2DObjectBehaviorFlags.None | V2DObjectBehaviorFlags.SmoothScaling | V2DObjectBehaviorFlags.Angulable);
                 
                 
             }

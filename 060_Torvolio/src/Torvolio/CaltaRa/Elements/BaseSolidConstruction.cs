@@ -272,7 +272,7 @@ namespace Torvolio.CaltaRa.Elements
                         if (solidFace.Plane.Normal.z > 0 && !Util.NearZero(solidFace.Plane.Normal.z))
                         {
                             viewMan.InsertPoly3Ex(this, solidFace.Poly, lineProps, fillProps,
-                                 V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.ReshapeHandlesVisible | V2DObjectBehaviorFlags.Visible);
+                                 V2DObjectBehaviorFlags.Movable | V2DObjectBehaviorFlags.Modifiable | V2DObjectBehaviorFlags.Visible);
                         }
                     }
                 }

@@ -116,7 +116,7 @@ namespace Torvolio.CaltaRa.Elements {
 			// In plan view a stretch-handle point is placed at the insertion point, and the solid
 			// is filled with the material's fill style.
 			if (viewMan is ViewManTopView) {
-				viewMan.InsertPoint(this, position, MarkerProperties.Default, V2DObjectBehaviorFlags.ReshapeHandlesVisible);
+				viewMan.InsertPoint(this, position, MarkerProperties.Default, V2DObjectBehaviorFlags.Movable);
 			    InsertSolid2DRep(viewMan, new LineProperties(), BeamProps.Material.FillStyle);
 			}
 

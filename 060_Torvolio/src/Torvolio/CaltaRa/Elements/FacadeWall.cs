@@ -65,7 +65,7 @@ namespace Torvolio.CaltaRa.Elements
 
             if (viewMan is ViewManTopView) {
                 // An invisible center line still gives the wall stretch handles in plan.
-                viewMan.InsertLineSegment(this, centerLine.p1, centerLine.p2, LineProperties.Empty, V2DObjectBehaviorFlags.ReshapeHandlesVisible);
+                viewMan.InsertLineSegment(this, centerLine.p1, centerLine.p2, LineProperties.Empty, V2DObjectBehaviorFlags.Movable);
 
                 LineProperties lineProperties = new LineProperties {
                                                                             PenStyle =
