@@ -1,6 +1,9 @@
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
+using ToolStrip = System.Windows.Forms.ToolStrip;
+using ToolStripItem = System.Windows.Forms.ToolStripItem;
+using Infragistics.Win.UltraWinToolbars;
 using Infragistics.Win.UltraWinTree;
 using Torvolio.CaltaRa;
 using Torvolio.CaltaRa.Model;
@@ -35,6 +38,53 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Contains(story, tags);
                 Assert.Contains(story.CurrentFoil, tags);
                 Assert.Contains(doc.FoilShell, tags);
+            });
+        }
+
+        /// <summary>The explorer's Delete on a story of a building with three stories: the building keeps the two
+        /// others, the document no longer holds the story nor its foils, the tree no longer lists it and the
+        /// environment still lists the building once.</summary>
+        [Fact]
+        public void DeletingAStoryInTheExplorerRemovesItOnce()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BEnvironment env = AECManager.GetEnvironment(doc);
+                BBuilding building = env.Buildings.Cast<BBuilding>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                UltraTree tree = (UltraTree)typeof(DocumentViewer).GetField("tree", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(viewer);
+                System.Func<UltraTreeNode> docNode = () => tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc);
+                // a node made active and the explorer's tool clicked: on its toolbar, else in the tree's context menu
+                System.Action<object, string> click = (tag, key) =>
+                {
+                    tree.ActiveNode = Below(docNode()).First(n => n.Tag == tag);
+                    System.Windows.Forms.Application.DoEvents();
+                    ToolStripItem item = ProgramWindow.AllControls(viewer).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
+                        .FirstOrDefault(i => i.Tag is ToolBase t && t.Key == key && i.Available);
+                    if (item == null)
+                    {
+                        tree.ContextMenuStrip.Show(tree, System.Drawing.Point.Empty);
+                        item = tree.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Tag is ToolBase t && t.Key == key);
+                        tree.ContextMenuStrip.Close();
+                    }
+                    ProgramWindow.Answering("OK", item.PerformClick);
+                };
+                click(building, "NewStoryAbove");
+                click(building, "NewStoryAbove");
+                Assert.Equal(3, building.Stories.Count);
+                BStory story = building.Stories.Cast<BStory>().First();
+                List<BFoil> foils = story.Foils.BaseObjectList.Cast<BFoil>().ToList();
+
+                click(story, "Delete");
+                Assert.Equal(2, building.Stories.Count);
+                Assert.DoesNotContain(story, building.Stories.Cast<BStory>());
+                Assert.Null(doc.FindBaseObjectByGuid(story.ObjectGuid));
+                Assert.NotEmpty(foils);
+                Assert.Empty(foils.Where(foil => doc.DocumentGroup.BaseObjectList.Contains(foil)));
+                Assert.DoesNotContain(story, Below(docNode()).Select(node => node.Tag));
+                Assert.Equal(new[] { building }, env.Buildings.Cast<BBuilding>());
             });
         }
     }

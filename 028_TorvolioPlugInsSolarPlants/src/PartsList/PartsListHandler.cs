@@ -473,8 +473,8 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
 
       switch (e.Description)
       {
-        case BaseObjectEventDescription.Added:
-        case BaseObjectEventDescription.Inserted:
+        case BaseObjectEventDescription.Append:
+        case BaseObjectEventDescription.AddObject:
           // New objects get a numbered default name, and the post-increment moves the counter on
           // for the next one.
           plantItems.Add(new PlantListItem(e.Sender.ObjectGuid, String.Format(Strings.strSolarPlantCounter, plantCounter++)));
@@ -502,8 +502,8 @@ namespace Torvolio.PlugIns.SolarPlants.PartsList
             UpdatePartsList(area1);
           }
           break;
-        case BaseObjectEventDescription.Removed:
-        case BaseObjectEventDescription.Deleted:
+        case BaseObjectEventDescription.Remove:
+        case BaseObjectEventDescription.DeleteObject:
           // If no entry matches, Find returns null and Remove leaves the list unchanged.
           plantItems.Remove(plantItems.Find(entry => entry.Guid == e.Sender.ObjectGuid));
           PartsListRebuilded?.Invoke(null, null);

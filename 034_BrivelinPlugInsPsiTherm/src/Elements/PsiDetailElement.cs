@@ -690,8 +690,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 			case BaseObjectEventDescription.Rotated:
 			case BaseObjectEventDescription.Scaled:
 			case BaseObjectEventDescription.Mirrored:
-			case BaseObjectEventDescription.Reshaped:
-			case BaseObjectEventDescription.ObjectChanged:
+			case BaseObjectEventDescription.Stretched:
+			case BaseObjectEventDescription.PropertiesChanged:
+			case BaseObjectEventDescription.Replaced:
 			{
 				// Children of this detail rebuild only when the counter in Data is missing or
 				// below 2, so a batch notification rebuilds once.
@@ -722,7 +723,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				break;
 			}
 			// An undo rebuilds only when a result plot exists.
-			case BaseObjectEventDescription.ObjectUndoChanged:
+			case BaseObjectEventDescription.Undone:
 				if (Equals(GetParent(eventArgs.Sender)) && femPlot != null)
 				{
 					ClearCache();

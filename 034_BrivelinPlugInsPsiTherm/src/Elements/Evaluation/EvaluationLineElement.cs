@@ -134,19 +134,19 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		{
 			switch (eventArgs.Description)
 			{
-				case BaseObjectEventDescription.ObjectChanged :
+				case BaseObjectEventDescription.ColorChanged :
 					break;
-				case BaseObjectEventDescription.ObjectUpdated :
+				case BaseObjectEventDescription.FillColorChanged :
 					break;
 				case BaseObjectEventDescription.ObjectDeleted :
 					break;
-				case BaseObjectEventDescription.ObjectUndoInserted :
+				case BaseObjectEventDescription.UndoRedoNodeCreated :
 					break;
-				case BaseObjectEventDescription.ObjectResized :
+				case BaseObjectEventDescription.ZLengthChanged  :
 					break;
-				case BaseObjectEventDescription.ObjectMoved :
+				case BaseObjectEventDescription.ZPositionChanged :
 					break;
-				case BaseObjectEventDescription.MaterialUpdated :
+				case BaseObjectEventDescription.ZMaterialChanged :
 					break;
 			}
 		}

@@ -170,7 +170,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.SuperElements
     {
       BaseObjectEventDescription description = eventArgs.Description;
       if ((description == BaseObjectEventDescription.Changed) ||
-        (description == BaseObjectEventDescription.ObjectChanged) ||
+        (description == BaseObjectEventDescription.Deserialized) ||
         (description == BaseObjectEventDescription.MergedFrom))
       {
         // The parent link is made only once; later change events do nothing while a parent is set,

@@ -151,7 +151,7 @@ namespace Torvolio.DalbeNia
 					isUpdating = false;
 				}
 			}
-			else if (args.Description == BaseObjectEventDescription.ObjectUndoChanged)
+			else if (args.Description == BaseObjectEventDescription.ValuesChanged)
 			{
 				#region FoilSetCurrent
 				// This event only for
@@ -247,7 +247,7 @@ namespace Torvolio.DalbeNia
 				}
 				#endregion
 			}
-			else if (args.Description == BaseObjectEventDescription.ObjectDocRemoved)
+			else if (args.Description == BaseObjectEventDescription.ObjectRemoved)
 			{
 				#region ObjectRemoved
 				BBuilding oldBuild = args.Sender as BBuilding;
@@ -301,14 +301,11 @@ namespace Torvolio.DalbeNia
 				if (build != null)
 				{
 					BEnvironment env = build.Parent as BEnvironment;
-					// Adds the building only if the environment does not hold it yet, as for stories.
-					if (env != null && !env.Buildings.Contains(build))
+					if (env != null)
 					{
 						env.AddBuilding(build);
 					}
-					// Set ActiveFoil; a new building gets its first story only after it is inserted, and
-					// AddNewBuilding sets the foil then.
-					if (build.CurrentStory != null)
+					// Set ActiveFoil
 					foreach (IView view in doc.Views)
 					{
 						view.ViewMap.ActiveFoil = build.CurrentStory.CurrentFoil;

@@ -209,7 +209,7 @@ namespace DortaRo.Elements
                 {
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.Inserted:
+                        case BaseObjectEventDescription.Insert:
                             {
                                 NcElement ncEle = eventSender as NcElement;
                                 // A guid is added only once, so repeated Insert events do not
@@ -229,8 +229,8 @@ namespace DortaRo.Elements
                                 }
                             }
                             break;
-                        case BaseObjectEventDescription.Moved:
-                        case BaseObjectEventDescription.Rotated:
+                        case BaseObjectEventDescription.Translation:
+                        case BaseObjectEventDescription.Rotation:
                             // Moving or turning a cutting element drops it from the edit list, so
                             // the cut no longer applies.
                             if (this.DiffElementGuids.Count > 0)
@@ -295,7 +295,7 @@ namespace DortaRo.Elements
                                 this.Document.ViewManInsert(this as BaseObject, true);
                             }
                             break;
-                        case BaseObjectEventDescription.Changed:
+                        case BaseObjectEventDescription.ChangeState:
                             {
                                 this.Document.ViewManRemove(this as BaseObject, true);
                                 if (this.visualizationObject != null)
@@ -426,7 +426,7 @@ namespace DortaRo.Elements
         public void CallUpdateModifiedObjectChanged()
         {
             // Sent as ChangeState, which always rebuilds, whatever the edit list holds.
-            this.UpdateModified(new BaseObjectEventArgs(this, BaseObjectEventDescription.Changed, null));
+            this.UpdateModified(new BaseObjectEventArgs(this, BaseObjectEventDescription.ChangeState, null));
         }
 
         public void CreateNcElementViewObject()

@@ -487,14 +487,14 @@ namespace Torvolio.CaltaRa {
 
             switch (reason) {
                 case BaseObjectEventDescription.Created:
-                case BaseObjectEventDescription.ObjectUndoInserted:
+                case BaseObjectEventDescription.CreatedForUndo:
                     InsertElement(element);
                     break;
                 case BaseObjectEventDescription.Deleted:
-                case BaseObjectEventDescription.ObjectUndoRemoved:
+                case BaseObjectEventDescription.DeletedForUndo:
                     RemoveElement(element, null);
                     break;
-                case BaseObjectEventDescription.ObjectUpdated:
+                case BaseObjectEventDescription.Updated:
                     ChangeElement(element, reactive);
                     break;
                 case BaseObjectEventDescription.Moved:

@@ -610,7 +610,7 @@ public sealed partial class AECManager
     BaseObjectCollList collection = Mutation.CollectMutatorTargets((IMutatorObject) baseSolidSubtraction);
     if (collection == null)
       return;
-    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.GeometryChanged);
+    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.Geometry);
     ((BaseObject) baseSolidSubtraction).Document.FinalizeMutationUpdate(collection, old);
   }
 
@@ -634,7 +634,7 @@ public sealed partial class AECManager
       if (baseObject is IMutatorTarget mutatorTarget && mutatorTarget.HasBeenMutated)
         baseObjectCollList.Add((IBaseObject) mutatorTarget);
     }
-    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.Mutate);
+    BaseObjectCollList old = ((BaseObject) baseSolidSubtraction).Document.InitializeMutationUpdate(collection, BaseObjectEventDescription.Mutation);
     // Rebuilds run between InitializeMutationUpdate and FinalizeMutationUpdate, so the update
     // covers their changes.
     foreach (IBaseObject baseObject in baseObjectCollList)

@@ -99,7 +99,7 @@ namespace Torvolio.CaltaRa
 		public override void UpdateModified( BaseObjectEventArgs eventArgs )
 		{
 			base.UpdateModified( eventArgs );
-			if ( eventArgs.Description == BaseObjectEventDescription.ObjectFinalizedTransform )
+			if ( eventArgs.Description == BaseObjectEventDescription.TransformEnd )
 			{
 				BFoilAEC foil = eventArgs.Data as BFoilAEC;
 				if ( foil != null )

@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 			{
 				switch(eventArgs.Description) 
 				{
-					case BaseObjectEventDescription.ObjectChanged : 
+					case BaseObjectEventDescription.Properties : 
 					{
 						// The Editable test can never hold inside the Properties case, so only an
 						// opening as data triggers a reapply here.
@@ -97,7 +97,8 @@ namespace Torvolio.PlugIns.SurfaceEditor
 						}
 					break;					
 					}
-					case BaseObjectEventDescription.ObjectMoved : 
+					case BaseObjectEventDescription.Move : 
+					case BaseObjectEventDescription.ObjectMoved : // the translation a base object's Move reports
 					{
 						// The false argument passes on to Move; the data must be a Vector3 or the
 						// cast throws.
@@ -110,7 +111,7 @@ namespace Torvolio.PlugIns.SurfaceEditor
 							isMoving = true ;
 					break;
 					}
-					case BaseObjectEventDescription.ObjectRotated : 
+					case BaseObjectEventDescription.Rotate : 
 					{
 						BaseObjectEventDataRotated data = eventArgs.Data as BaseObjectEventDataRotated ; 
 						// Rotate events without rotation data are ignored rather than failing.

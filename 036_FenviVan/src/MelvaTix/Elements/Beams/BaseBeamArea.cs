@@ -178,9 +178,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
         base.UpdateModified(eventArgs);
 
         var eventDescr = eventArgs.Description;
-        if (eventDescr != BaseObjectEventDescription.None)
+        if (eventDescr != BaseObjectEventDescription.NoNotifiation)
         {
-          if (eventDescr == BaseObjectEventDescription.Changed)
+          if (eventDescr == BaseObjectEventDescription.PropertyChanged)
           {
             // Only a direct, non-reactive property change on an area marks the enclosing roof as
             // free timber work, so reactive updates do not switch that state.

@@ -216,7 +216,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Girder Changed / Moved / ...
                 case BaseObjectEventDescription.ASSOCIATED_CHANGED:
-                case BaseObjectEventDescription.GeometryChanged:
+                case BaseObjectEventDescription.REPLACE_SOLIDS:
 
                     // The joint is rebuilt before the girders are clipped, so OnClipElement works
                     // against the current solids.
@@ -279,19 +279,19 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     {
                         case BaseObjectEventDescription.ASSOCIATED_CHANGED:
                             break;
-                        case BaseObjectEventDescription.ObjectUpdated:
+                        case BaseObjectEventDescription.DATA__APPLIED:
                             break;
-                        case BaseObjectEventDescription.ObjectFinalizedUpdate:
+                        case BaseObjectEventDescription.DATA__REAPPLIED:
                             break;
-                        case BaseObjectEventDescription.Moved:
+                        case BaseObjectEventDescription.MOTION:
                             break;
-                        case BaseObjectEventDescription.ObjectFinalizedTransform:
+                        case BaseObjectEventDescription.MOTION__FINISHED:
                             break;
-                        case BaseObjectEventDescription.GeometryChanged:
+                        case BaseObjectEventDescription.REPLACE_SOLIDS:
                             break;
-                        case BaseObjectEventDescription.Reshaped:
+                        case BaseObjectEventDescription.SECTION_VIEWS:
                             break;
-                        case BaseObjectEventDescription.MaterialUpdated:
+                        case BaseObjectEventDescription.VISUALIZATION_CHANGED:
                             break;
                     }
                 }

@@ -207,21 +207,21 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.GeometryChanged:
+                        case BaseObjectEventDescription.BaseObjectCalculateMesh:
                             break;
-                        case BaseObjectEventDescription.ASSOCIATED_CHANGED:
+                        case BaseObjectEventDescription.BaseObjectRefChanged:
                             break;
-                        case BaseObjectEventDescription.Moved:
+                        case BaseObjectEventDescription.BaseObjectPositionChanged:
                             break;
-                        case BaseObjectEventDescription.Reshaped:
+                        case BaseObjectEventDescription.BaseObjectMeshVersionChanged:
                             break;
-                        case BaseObjectEventDescription.Added:
+                        case BaseObjectEventDescription.ObjectAddedToJoint:
                             // Adding the element to a joint makes it keep a reference to that
                             // joint.
                             this.AddReferenceTo(joint);
                             break;
-                        case BaseObjectEventDescription.Changed:
-                        case BaseObjectEventDescription.Created:
+                        case BaseObjectEventDescription.BaseObjectParameterChanged:
+                        case BaseObjectEventDescription.BaseObjectCreated:
                             // this notification can occure during the joint
                             // creation when the elements were added to the collection.
                             // Refresh the view to update the element settings.

@@ -462,7 +462,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     switch( eventArgs.Description )
                     {
-                        case BaseObjectEventDescription.Changed:
+                        case BaseObjectEventDescription.ePropertyChanged:
 
                             int exSkArt = -1;
                             Matrix34 mrk = null;
@@ -486,7 +486,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
                             UpdateBoughFromProperties();
                             break;
-                        case BaseObjectEventDescription.MaterialUpdated:
+                        case BaseObjectEventDescription.eMatMatChanged:
                             // Material changes do not rebuild manually edited geometry.
                             if( IsManuel(ComponentManuelFlags.geometrical) )
                                 break;
@@ -495,7 +495,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             
                             ConstructSolidGeometry();
                             break;
-                        case BaseObjectEventDescription.Inserted:
+                        case BaseObjectEventDescription.eChildCalculatedByParent:
                             // Nach dem Einfuegen wieder in die urspruengliche Dachflaeche einhaengen.
                             if( dachflaeche != null && !eventArgs.Reactive )
                             {

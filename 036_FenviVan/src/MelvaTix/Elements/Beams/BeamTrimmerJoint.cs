@@ -139,7 +139,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             base.OnBaseObjectNotification(eventArgs);
 
-            if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
+            if (eventArgs.Description == BaseObjectEventDescription.ChildModified)
             {
                 BaseRoofWindow brw = eventArgs.Sender as BaseRoofWindow;
 
@@ -430,7 +430,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.ChildElementModified:
+                        case BaseObjectEventDescription.ChildModified:
                             // Every roof window and chimney on the owning roof face is checked,
                             // and only those this trimmer references set the flag. A trimmer
                             // without a roof face parent is skipped.
@@ -520,7 +520,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             }
                             break;
 
-                        case BaseObjectEventDescription.Added:
+                        case BaseObjectEventDescription.AddedToObject:
                             //Wird ein neues Replacement hinzugefuegt, werden alle
                             //Trimmers in der Bau-Struktur
                             //neu berechnet.

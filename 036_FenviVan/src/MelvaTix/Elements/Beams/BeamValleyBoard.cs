@@ -699,7 +699,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 BaseRoofShape baseRoofShape = null;
                 // On rebuild the board is redrawn through its roof shape; outside a shape it
                 // rebuilds its own geometry.
-                if (eventArgs.Description == BaseObjectEventDescription.Modified)
+                if (eventArgs.Description == BaseObjectEventDescription.eRebuild)
                 {
                     baseRoofShape = (base.FindParent(typeof(BaseRoofShape)) as BaseRoofShape);
                     if (baseRoofShape != null)

@@ -84,8 +84,8 @@ namespace FenviVan.MelvaTix.Elements.Panels {
             base.OnBaseObjectNotification(eventArgs);
             BaseObjectEventDescription desc = eventArgs.Description;
             switch (desc) {
-                case BaseObjectEventDescription.Modified:
-                case BaseObjectEventDescription.Deleted: {
+                case BaseObjectEventDescription.BoeReferencedObjectModified:
+                case BaseObjectEventDescription.BoeDetachingReferenceWithDestry: {
                     // von Parent aus abdrehen...
                     // Parent-Forms beachten...
                     if (this.Parent == eventArgs.Sender) // PB kann auch ein Kind sein
@@ -113,7 +113,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
             // nach Openingänderung oder -erzeugung am Wänden werden die erzeugten Öffungen
             // der Wand an Panele weitergeleitet
             switch (desc) {
-                case BaseObjectEventDescription.Transformed: {
+                case BaseObjectEventDescription.BoeTransformationChanged: {
                     // Only a wall moving or changing rebuilds the pockets. The panel is taken out
                     // of the view manager while its solids are rebuilt and put back afterwards, so
                     // the view is refreshed from the new geometry.

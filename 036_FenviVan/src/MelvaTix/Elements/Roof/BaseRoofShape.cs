@@ -2517,10 +2517,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     DormerToolBase.ClearRoofSurfaceBuffer();
                     switch (eventArgs.Description)
                     {
-                        case BaseObjectEventDescription.ObjectUpdated:
+                        case BaseObjectEventDescription.VisibilityChanged:
                             break;
-                        case BaseObjectEventDescription.Changed:
-                        case BaseObjectEventDescription.MaterialUpdated:
+                        case BaseObjectEventDescription.Value:
+                        case BaseObjectEventDescription.Material:
                             break;
                         case BaseObjectEventDescription.ObjectChanged:
                             bool viewManDisabled = Document.DisableAllViewMans(ViewManEnableToggleFlags.FlagViewMan3DAllRedrawing | ViewManEnableToggleFlags.AccumulateUpdates);
@@ -2537,7 +2537,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 Document.EnableAllViewMans(true);
                             }
                             break;
-                        case BaseObjectEventDescription.ChildElementModified:
+                        case BaseObjectEventDescription.Crease:
                             // Only reactive crease changes rebuild purlins and geometry.
                             if (eventArgs.Reactive)
                             {                               
@@ -3657,7 +3657,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             base.OnBaseObjectNotification(eventArgs);
             if (eventArgs.Sender is BaseChimney &&
-                eventArgs.Description == BaseObjectEventDescription.Changed &&
+                eventArgs.Description == BaseObjectEventDescription.Value &&
                 !eventArgs.Reactive)
             {
                 // Only direct chimney value changes trigger an update, not reactive ones.

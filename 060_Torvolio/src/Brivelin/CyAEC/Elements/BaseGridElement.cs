@@ -510,9 +510,9 @@ namespace Torvolio.CaltaRa.Elements
             switch (eventArgs.Description)
             {
                 case BaseObjectEventDescription.Changed:
-                    // Inside the Changed case the None test is always false; only a BaseOpening as
+                    // Inside the Changed case the Mask test is always false; only a BaseOpening as
                     // data triggers the update.
-                    if (eventArgs.Data is BaseOpening || (eventArgs.Description == BaseObjectEventDescription.None && eventArgs.Data == null))
+                    if (eventArgs.Data is BaseOpening || (eventArgs.Description == BaseObjectEventDescription.Mask && eventArgs.Data == null))
                     {
                         if (Props is BaseGridProperties gridProps) 
                             gridProps.UpdateFieldPolys();

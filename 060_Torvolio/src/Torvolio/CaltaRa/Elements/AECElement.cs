@@ -541,7 +541,7 @@ namespace Torvolio.CaltaRa.Elements
 
         switch (eventArgs.Description)
         {
-          case BaseObjectEventDescription.ASSOCIATED_CHANGED:
+          case BaseObjectEventDescription.BelongingElementInserted:
             {
               if (!eventArgs.Reactive)
               {
@@ -600,7 +600,7 @@ namespace Torvolio.CaltaRa.Elements
       // Texture fitting applies only to events this element sent itself.
       if (eventArgs.Sender == this)
       {
-        if (eventArgs.Description == BaseObjectEventDescription.None ||
+        if (eventArgs.Description == BaseObjectEventDescription.All ||
       eventArgs.Description == BaseObjectEventDescription.MaterialUpdated)
         {
           BaseObjectEventDroppedMaterial eventData = eventArgs.Data as BaseObjectEventDroppedMaterial;
@@ -736,7 +736,7 @@ namespace Torvolio.CaltaRa.Elements
       // This guards against reacting to events caused by this element's own update.
       if (this.updatingObject)
         return;
-      if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged)
+      if (eventArgs.Description == BaseObjectEventDescription.ModifiedOtherData)
         return;
 
       // flag for disable view mans (used for rotate, mirror and move operation)
@@ -774,7 +774,7 @@ namespace Torvolio.CaltaRa.Elements
               parentObj.ReAttachReferenceTo(this);
             this.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Inserted, null, true);
             break;
-          case BaseObjectEventDescription.ASSOCIATED_CHANGED:
+          case BaseObjectEventDescription.ReferenceExchanged:
             BaseObject insertingObject = eventArgs.Data as BaseObject;
             if (insertingObject != null)
               this.ExChangeReference(eventArgs.Sender, insertingObject);
@@ -893,7 +893,7 @@ namespace Torvolio.CaltaRa.Elements
               this.RemoveChildElement(senderAec, true);
             }
             break;
-          case BaseObjectEventDescription.ASSOCIATED_CHANGED:
+          case BaseObjectEventDescription.ReferenceExchanged:
             AECElement senderAecClone = eventArgs.Data as AECElement ;
             if (senderAecClone != null)
             {

@@ -781,7 +781,11 @@ namespace Torvolio.CaltaRa.Elements
                         // Case 1.1.
                         // (MODIFIED/CYMATHMODIFIED/ELEMENTATTACHED/ELEMENTDETACHED/ELEMENTVISIBILITYCHANGED), refresh everything
                         case BaseObjectEventDescription.ChildElementModified:
-                        case BaseObjectEventDescription.ObjectChanged:
+                        case BaseObjectEventDescription.ModifiedPropertyReactive:
+                        case BaseObjectEventDescription.ChildElementAttached:
+                        case BaseObjectEventDescription.ChildElementDetached:
+                        case BaseObjectEventDescription.ChildElementVisibilityChanged:
+                        case BaseObjectEventDescription.ChildElementVisuPropsChanged:
                             // Reactive notifications are ignored here, so a rebuild cannot trigger
                             // another one.
                             if (eventArgs.Reactive)
@@ -810,7 +814,8 @@ namespace Torvolio.CaltaRa.Elements
 
                         // Case 1.2.
                         // Reconstruct solid geometry for this Ceiling, and do not refresh 2D
-                        case BaseObjectEventDescription.GeometryChanged:
+                        case BaseObjectEventDescription.GeoPropModified:
+                        case BaseObjectEventDescription.GeoPropModifiedReactive:
 
                             solved = Document.DisableAllViewMans(this.ViewManUpdateFlags);
 

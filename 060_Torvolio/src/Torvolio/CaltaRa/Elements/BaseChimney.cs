@@ -1562,8 +1562,8 @@ namespace Torvolio.CaltaRa.Elements
 
                     case BaseObjectEventDescription.Inserted:
                     case BaseObjectEventDescription.Deleted:
-                    case BaseObjectEventDescription.ObjectDocRemoved:
-                    case BaseObjectEventDescription.ObjectDocInserted:
+                    case BaseObjectEventDescription.Taken:
+                    case BaseObjectEventDescription.Free:
                         var parent = ParentRoof;
                         if (parent != null && parent.IsTreeElement)
                             parent.UpdateBough(parent);

@@ -502,7 +502,7 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.Description)
 			{
-				case BaseObjectEventDescription.ObjectDocInserted:
+				case BaseObjectEventDescription.NewlyInserted:
 					if (!isTree)
 						break;
 
@@ -534,7 +534,7 @@ namespace Torvolio.CaltaRa.Elements
 					}
 					break;
 
-				case BaseObjectEventDescription.GeometryChanged:
+				case BaseObjectEventDescription.UpdatedClipping:
 					AECManager.UpdateClipping(Document);
 					break;
 			}

@@ -220,7 +220,7 @@ namespace Torvolio.CaltaRa.Elements
 			// On a level change, holes from the story returned by GetAdjacentStory whose insertion
 			// point lies inside this contour are added as openings and cut. The floor is taken out
 			// of the views around this work and put back afterwards.
-			if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged)
+			if (eventArgs.Description == BaseObjectEventDescription.ExtOperationLevelChange)
 			{
 				BStory storyFromFoil = AECManager.GetStoryFromFoil(Document, Foil);
 				if (storyFromFoil != null)
@@ -372,9 +372,10 @@ namespace Torvolio.CaltaRa.Elements
 				switch (eventArgs.Description)
 				{
 					case BaseObjectEventDescription.GeometryChanged:
-					case BaseObjectEventDescription.MaterialUpdated:
-					case BaseObjectEventDescription.ObjectChanged:
-					case BaseObjectEventDescription.ASSOCIATED_CHANGED:
+					case BaseObjectEventDescription.MaterialChanged:
+					case BaseObjectEventDescription.PropertyChanged:
+					case BaseObjectEventDescription.PropertyValueChanged:
+					case BaseObjectEventDescription.ParentGroupChanged:
 						// Reactive notifications are skipped here, so only direct changes to an
 						// opening trigger a rebuild.
 						if (!eventArgs.Reactive)
@@ -397,7 +398,7 @@ namespace Torvolio.CaltaRa.Elements
 						}
 						return;
 					case BaseObjectEventDescription.Deleted:
-					case BaseObjectEventDescription.BelongingElementRemoved:
+					case BaseObjectEventDescription.OwnerChanged:
 						bool flag1 = Document.DisableAllViewMans(ViewManUpdateFlags);
 						try
 						{

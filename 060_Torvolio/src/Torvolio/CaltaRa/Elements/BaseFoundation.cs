@@ -499,7 +499,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             this.ConstructSolidGeometry();
             if (fireChangedEvent)
-                base.FireBaseObjectModifiedEvent (BaseObjectEventDescription.ChildElementModified, null);
+                base.FireBaseObjectModifiedEvent (BaseObjectEventDescription.StructureChanged, null);
         }
 
 

@@ -408,7 +408,7 @@ namespace Torvolio.CaltaRa.Elements
 						UpdateModified( new BaseObjectEventArgs( this, BaseObjectEventDescription.ObjectUpdated, null ) );
 						FireBaseObjectModifiedEvent( BaseObjectEventDescription.ObjectUpdated );
 						UpdateModified( new BaseObjectEventArgs( this, BaseObjectEventDescription.ObjectUpdated, null ) );
-						FireBaseObjectModifiedEvent( BaseObjectEventDescription.ObjectFinalizedUpdate );
+						FireBaseObjectModifiedEvent( BaseObjectEventDescription.ModificationCompleted );
 
 						if ( !AECManager.ClippingEnabled() )
 						{

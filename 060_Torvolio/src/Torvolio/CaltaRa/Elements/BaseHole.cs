@@ -375,7 +375,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				switch (eventArgs.Description)
 				{
-					case BaseObjectEventDescription.Reshaped:
+					case BaseObjectEventDescription.Reshape:
 						if (!eventArgs.Reactive)
 						{
 							OnParentChanged();
@@ -388,7 +388,7 @@ namespace Torvolio.CaltaRa.Elements
 						break;
 					//Ceiling got modified, so we must make sure the property values keep
 					//still reasonable
-					case BaseObjectEventDescription.ObjectChanged:
+					case BaseObjectEventDescription.General:
 						if (!eventArgs.Reactive)
 						{
 							// View managers stay off while the hole is removed, rebuilt and put
@@ -400,7 +400,7 @@ namespace Torvolio.CaltaRa.Elements
 								OnParentChanged();
 								ConstructSolidGeometry();
 								this.Document.ViewManInsert(this, false);
-								FireBaseObjectModifiedEvent(BaseObjectEventDescription.ObjectChanged);
+								FireBaseObjectModifiedEvent(BaseObjectEventDescription.General);
 							}
 							finally
 							{

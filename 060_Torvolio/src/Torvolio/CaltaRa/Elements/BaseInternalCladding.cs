@@ -187,7 +187,7 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			// The removal of any room sender, not only the owning one, removes this element. The
 			// removal goes through the undo path.
-			if (eventArgs.Sender is Torvolio.CaltaRa.Model.BRoom && eventArgs.Description == Torvolio.CyCore.BaseObjectEventDescription.ObjectDocRemoved)
+			if (eventArgs.Sender is Torvolio.CaltaRa.Model.BRoom && eventArgs.Description == Torvolio.CyCore.BaseObjectEventDescription.DocumentRemove)
 			{
 				base.Document.Remove(this, Document.UndoMode.CreateItem);
 				return;
@@ -202,19 +202,23 @@ namespace Torvolio.CaltaRa.Elements
 				}
 				switch (eventArgs.Description)
 				{
-					case Torvolio.CyCore.BaseObjectEventDescription.ObjectChanged:
-					case Torvolio.CyCore.BaseObjectEventDescription.MaterialUpdated:
+					case Torvolio.CyCore.BaseObjectEventDescription.PropsChanged:
+					case Torvolio.CyCore.BaseObjectEventDescription.MaterialChanged:
 					case Torvolio.CyCore.BaseObjectEventDescription.GeometryChanged:
+					case Torvolio.CyCore.BaseObjectEventDescription.ClassificationChanged:
+					case Torvolio.CyCore.BaseObjectEventDescription.PropReferenceModify:
 						break;
 					// A removed or export-forced opening drops this element's view representation
 					// immediately.
-					case Torvolio.CyCore.BaseObjectEventDescription.ObjectDocRemoved:
-					case Torvolio.CyCore.BaseObjectEventDescription.ObjectUpdated:
+					case Torvolio.CyCore.BaseObjectEventDescription.DocumentRemove:
+					case Torvolio.CyCore.BaseObjectEventDescription.ExportForce:
 						base.Document.ViewManRemove(this, updateOnly: true);
 						return;
-					case Torvolio.CyCore.BaseObjectEventDescription.ObjectDocInserted:
+					case Torvolio.CyCore.BaseObjectEventDescription.DocumentAdd:
 					case Torvolio.CyCore.BaseObjectEventDescription.Modified:
-					case Torvolio.CyCore.BaseObjectEventDescription.ASSOCIATED_CHANGED:
+					case Torvolio.CyCore.BaseObjectEventDescription.VisibilityChanged:
+					case Torvolio.CyCore.BaseObjectEventDescription.LayerChanged:
+					case Torvolio.CyCore.BaseObjectEventDescription.ReferenceAdded:
 						_ = eventArgs.Reactive;
 						return;
 				}

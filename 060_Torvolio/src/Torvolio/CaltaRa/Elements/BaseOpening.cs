@@ -421,7 +421,7 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.Description)
 			{
-				case BaseObjectEventDescription.ObjectChanged:
+				case BaseObjectEventDescription.PropertiesChanged:
 					if (!eventArgs.Reactive)
 					{
 						OnParentChanged();

@@ -302,11 +302,12 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.Description)
 			{
-				case BaseObjectEventDescription.ObjectUpdated:
+				case BaseObjectEventDescription.Selected:
+				case BaseObjectEventDescription.Unselected:
 				{
 					break;
 				}
-				case BaseObjectEventDescription.ObjectDocRemoved:
+				case BaseObjectEventDescription.Removing:
 				{
 					// Before removal, each roof window is placed again on its crease and the
 					// solids are recreated, but preview objects skip this.
@@ -340,7 +341,7 @@ namespace Torvolio.CaltaRa.Elements
 				BaseDormer dormer = eventArgs.Sender as BaseDormer;
 				switch (eventArgs.Description)
 				{
-					case BaseObjectEventDescription.ObjectDocRemoved:
+					case BaseObjectEventDescription.Removing:
 					case BaseObjectEventDescription.Transformed:
 					case BaseObjectEventDescription.Moved:
 					case BaseObjectEventDescription.Scaled:

@@ -355,7 +355,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (Parent == eventArgs.Sender)
 			{
 				BaseObjectEventDescription eventDescription = eventArgs.Description;
-				if (eventDescription == BaseObjectEventDescription.ChildElementModified)
+				if (eventDescription == BaseObjectEventDescription.ChildBorn)
 				{
 					if (!eventArgs.Reactive)
 					{

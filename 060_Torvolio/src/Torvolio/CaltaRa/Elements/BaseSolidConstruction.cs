@@ -229,8 +229,8 @@ namespace Torvolio.CaltaRa.Elements
         {
             base.UpdateModified(eventArgs);
 
-            if (eventArgs.Description == BaseObjectEventDescription.ObjectMaterialDropped
-                || eventArgs.Description == BaseObjectEventDescription.ObjectMaterialDropped)
+            if (eventArgs.Description == BaseObjectEventDescription.DroppedOnCanvas
+                || eventArgs.Description == BaseObjectEventDescription.DroppedOnSceneAll)
             {
                 BaseObjectEventDroppedMaterial droppedNode = eventArgs.Data as BaseObjectEventDroppedMaterial;
                 if (droppedNode != null)

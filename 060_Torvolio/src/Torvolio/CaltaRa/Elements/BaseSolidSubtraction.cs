@@ -145,7 +145,7 @@ namespace Torvolio.CaltaRa.Elements {
 
 		public override void UpdateModified(BaseObjectEventArgs eventArgs) {
 			base.UpdateModified(eventArgs);
-			if ((eventArgs.Description == BaseObjectEventDescription.ObjectDocRemoved) || (eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)) {
+			if ((eventArgs.Description == BaseObjectEventDescription.Remove) || (eventArgs.Description == BaseObjectEventDescription.Delete)) {
 				BaseObjectEventDroppedMaterial droppedMaterial = eventArgs.Data as BaseObjectEventDroppedMaterial;
 				if (droppedMaterial != null) {
 					// Frees the preview image cached in the Tag of the dropped material's visual
@@ -159,23 +159,23 @@ namespace Torvolio.CaltaRa.Elements {
 						}
 					}
 				}
-			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMoved) || (eventArgs.Description == BaseObjectEventDescription.Created)) {
+			} else if ((eventArgs.Description == BaseObjectEventDescription.ElementMove) || (eventArgs.Description == BaseObjectEventDescription.ElementCopy)) {
 				SolidSubtractionProperties subtractionProps = SolidProps;
 				if (subtractionProps != null) {
 					subtractionProps.OnParentUpdatedEventHandler(eventArgs);
 				}
 				UpdateDetectionArgs();
-			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMoved) || (eventArgs.Description == BaseObjectEventDescription.Created)) {
+			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMove) || (eventArgs.Description == BaseObjectEventDescription.ObjectCopy)) {
 				SolidSubtractionProperties subtractionProps = SolidProps;
 				if (subtractionProps != null) {
 					subtractionProps.OnChildChangedEventHandler(eventArgs);
 				}
-			} else if ((eventArgs.Description == BaseObjectEventDescription.ObjectMoved) || (eventArgs.Description == BaseObjectEventDescription.ObjectResized) || (eventArgs.Description == BaseObjectEventDescription.ObjectDocInserted) || (eventArgs.Description == BaseObjectEventDescription.ObjectRotated) || (eventArgs.Description == BaseObjectEventDescription.ASSOCIATED_CHANGED) || (eventArgs.Description == BaseObjectEventDescription.ObjectTransformed) || (eventArgs.Description == BaseObjectEventDescription.ObjectTransformed)) {
+			} else if ((eventArgs.Description == BaseObjectEventDescription.ModifyElementMove) || (eventArgs.Description == BaseObjectEventDescription.ModifyElementScale) || (eventArgs.Description == BaseObjectEventDescription.ElementPlace) || (eventArgs.Description == BaseObjectEventDescription.ElementRotate) || (eventArgs.Description == BaseObjectEventDescription.ElementReferenceChanged) || (eventArgs.Description == BaseObjectEventDescription.ElementTransform) || (eventArgs.Description == BaseObjectEventDescription.ElementTransformed)) {
 				UpdateDetectionArgs();
 				// A shell foil needs the element re-registered with the manager after placement or
 				// transform changes; interactive moves and scales are excluded, presumably to
 				// avoid re-registering on every drag step.
-				if ((this.Foil is BFoilShell) && (eventArgs.Description != BaseObjectEventDescription.ObjectMoved) && (eventArgs.Description != BaseObjectEventDescription.ObjectResized)) {
+				if ((this.Foil is BFoilShell) && (eventArgs.Description != BaseObjectEventDescription.ModifyElementMove) && (eventArgs.Description != BaseObjectEventDescription.ModifyElementScale)) {
 					AECManager.ChangeElement(this, true, true, false);
 				}
 			}

@@ -496,7 +496,7 @@ namespace Torvolio.CaltaRa.Elements
                         }
                         break;
 
-                    case BaseObjectEventDescription.ObjectDocInserted:
+                    case BaseObjectEventDescription.Inserting:
                     case BaseObjectEventDescription.Inserted:
                         // A reactive insert pushes the hole through to the floor above. Otherwise
                         // the flag is cleared and the stair is rebuilt without an opening.

@@ -192,7 +192,7 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				// Description changed is to be ignored - due to the fact that moving an element causes it to be fired twice 
 				// first due to the actual move and second due to the coordinate system change in plan view we ignore it!
-				if(eventArgs.Description == CyCore.BaseObjectEventDescription.ObjectTransformed)
+				if(eventArgs.Description == CyCore.BaseObjectEventDescription.CSChanged)
 					return;
 
 
@@ -201,8 +201,8 @@ namespace Torvolio.CaltaRa.Elements
 					case CyCore.BaseObjectEventDescription.Changed:
 					case CyCore.BaseObjectEventDescription.Added:
 					case CyCore.BaseObjectEventDescription.Removed:
-					case CyCore.BaseObjectEventDescription.ASSOCIATED_CHANGED:
-					case CyCore.BaseObjectEventDescription.ChildElementModified:
+					case CyCore.BaseObjectEventDescription.ParentChanged:
+					case CyCore.BaseObjectEventDescription.ChildChanged:
 // Reactive notifications are ignored so that the Changed event fired below does not start another
 // rebuild.
 if (!eventArgs.Reactive)
@@ -221,10 +221,11 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 				}
 				switch(eventArgs.Description)
 				{
-					case CyCore.BaseObjectEventDescription.ObjectChanged:
+					case CyCore.BaseObjectEventDescription.Msg_AlignWall:
+					case CyCore.BaseObjectEventDescription.Msg_AlignCutOut:
 						FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 						break;
-					case CyCore.BaseObjectEventDescription.ObjectUpdated:
+					case CyCore.BaseObjectEventDescription.Transferred:
 						if(!eventArgs.Reactive)
 						{
 							// The transferred child makes bpl false before the element is changed.

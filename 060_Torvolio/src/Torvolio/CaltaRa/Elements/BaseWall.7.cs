@@ -301,7 +301,7 @@ namespace Torvolio.CaltaRa.Elements
 			isClipped = false;
 			if (fireChangedEvent)
 			{
-				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.None, null);
+				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.Undeterminded, null);
 			}
 		}
 
@@ -525,7 +525,7 @@ namespace Torvolio.CaltaRa.Elements
 			SubtractSolids(clipSolids);
 			if (clipSolids.Count > 0)
 			{
-				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.GeometryChanged, this, true);
+				base.FireBaseObjectModifiedEvent(BaseObjectEventDescription.SurfacesModified, this, true);
 			}
 		}
 
@@ -841,7 +841,7 @@ namespace Torvolio.CaltaRa.Elements
 		public override void UpdateModified(BaseObjectEventArgs eventArgs)
 		{
 			base.UpdateModified(eventArgs);
-			if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged || eventArgs.Description == BaseObjectEventDescription.MaterialUpdated)
+			if (eventArgs.Description == BaseObjectEventDescription.DataModified || eventArgs.Description == BaseObjectEventDescription.MaterialModified)
 			{
 				if (IsDormerWall)
 				{

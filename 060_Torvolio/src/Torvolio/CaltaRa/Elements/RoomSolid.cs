@@ -322,7 +322,7 @@ namespace Torvolio.CaltaRa.Elements
 			// Check for deleted parent
 			if (eventArgs.Sender is BRoom)
 			{
-				if (eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)
+				if (eventArgs.Description == BaseObjectEventDescription.OnDelete)
 				{
 					// The parent room was deleted, so this solid is removed too.
 					Document.Remove(this, Document.UndoMode.None);

@@ -146,7 +146,7 @@ namespace Torvolio.CaltaRa.Model
             // Rebuild terrain if needed
             if (eventArgs.Sender == this)
             {
-                if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged && eventArgs.Reactive == false)
+                if (eventArgs.Description == BaseObjectEventDescription.obedLevel && eventArgs.Reactive == false)
                 {
                     BEnvironment env = AECManager.GetEnvironment(objectDocument);
                     if (env != null && env.Terrain.TerrainObject != null)
@@ -200,8 +200,9 @@ namespace Torvolio.CaltaRa.Model
 
             switch (eventArgs.Description)
             {
-            case BaseObjectEventDescription.ObjectUndoRemoved:
-            case BaseObjectEventDescription.ObjectUndoChanged:
+            case BaseObjectEventDescription.obedUndoDelete:
+            case BaseObjectEventDescription.obedUndoAdd:
+            case BaseObjectEventDescription.obedReorderedChildrenRemoved:
             {
                 // Undo of add or delete first removes all stories without undo, and then the
                 // restored building reinserts its own stories.
@@ -213,7 +214,7 @@ namespace Torvolio.CaltaRa.Model
                 }
                 break;
             }
-            case BaseObjectEventDescription.ObjectUndoInserted:
+            case BaseObjectEventDescription.obedReorderedChildrenAdded:
                 this.UndoEventHandler(eventArgs);
                 break;
             }
@@ -1281,7 +1282,7 @@ namespace Torvolio.CaltaRa.Model
                     }
                 }
 
-                BaseObjectEventArgs eventArgs = new BaseObjectEventArgs(this, BaseObjectEventDescription.Modified, null, false);
+                BaseObjectEventArgs eventArgs = new BaseObjectEventArgs(this, BaseObjectEventDescription.obedModified, null, false);
                 foreach(BRoom room in newStory.Rooms)
                 {
                     room.Floor.UpdateModified(eventArgs);
@@ -1549,7 +1550,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 // When undoing a deletion, UndoInsert avoids a refresh that would call this
                 // handler again.
-                if (eventArgs != null &&  eventArgs.Description == BaseObjectEventDescription.ObjectUndoInserted)
+                if (eventArgs != null &&  eventArgs.Description == BaseObjectEventDescription.obedReorderedChildrenAdded)
                 {
                     // when undoing a deletion then do not insert in document - might cause a refresh (user screen) which would repeat
                     // this method in a loop but we use 'undo - insert' to avoid the refresh

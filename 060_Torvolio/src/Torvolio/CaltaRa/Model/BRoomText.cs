@@ -133,7 +133,7 @@ namespace Torvolio.CaltaRa.Model
 
 					// Tell the room through RemoveTextFellow before it is deleted, while the room is still
 					// reachable through Parent.
-					case BaseObjectEventDescription.ObjectDeleted:
+					case BaseObjectEventDescription.ObjectDeleting:
 					{
 						if (this.Parent is BRoom)
 						{

@@ -711,7 +711,7 @@ namespace Torvolio.CaltaRa.Model
 					ceiling.UpdateModified(new BaseObjectEventArgs(this, BaseObjectEventDescription.Moved, null));
 				}
 			}
-			if (eventArgs.Description == BaseObjectEventDescription.ObjectChanged)
+			if (eventArgs.Description == BaseObjectEventDescription.PropertiesApplyingData)
 			{
 				// Views are disabled during the update and enabled again only if this call
 				// disabled them.
@@ -971,13 +971,14 @@ namespace Torvolio.CaltaRa.Model
 			switch (eventArgs.Description)
 			{
 				case BaseObjectEventDescription.Removed:
-				case BaseObjectEventDescription.ObjectDocRemoved:
+				case BaseObjectEventDescription.Cut:
+				case BaseObjectEventDescription.ObjectDocRemoved: // the document's removal of the storey
 				{
 					// Removing or cutting the storey also takes its layers out, without undo.
 					this.RemoveAllFoils(Document.UndoMode.None);
 					break;
 				}
-				case BaseObjectEventDescription.ObjectUndoInserted:
+				case BaseObjectEventDescription.Restored:
 				{
 					this.reinsertFoils = true;
 					break;

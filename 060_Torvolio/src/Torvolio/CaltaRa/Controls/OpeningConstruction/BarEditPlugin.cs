@@ -53,7 +53,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		public override void  UpdateModified(Torvolio.CyCore.BaseObjectEventArgs eventArgs)
 		{
 			// Only DataChanged triggers a recompute, and null is passed to ComputeGeometry.
-			if (eventArgs.Description == BaseObjectEventDescription.Changed && this.bar != null)
+			if (eventArgs.Description == BaseObjectEventDescription.DataChanged && this.bar != null)
 			{
 				bar.ComputeGeometry(null);
 			}

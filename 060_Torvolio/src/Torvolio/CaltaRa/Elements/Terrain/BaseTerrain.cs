@@ -1209,7 +1209,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
         DoMutation();
 
         if(fireChangedEvent)
-          FireBaseObjectModifiedEvent(BaseObjectEventDescription.None, null);
+          FireBaseObjectModifiedEvent(BaseObjectEventDescription.Unspecified, null);
 
         Document.ViewManInsert(this, false);
       }

@@ -118,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 
 		public override void UpdateModified(BaseObjectEventArgs eventArgs)
 		{
-				if (eventArgs.Description == BaseObjectEventDescription.ObjectMoved)
+				if (eventArgs.Description == BaseObjectEventDescription.OBJECT_MOVED)
 				{
 					if (source != null)
 					{

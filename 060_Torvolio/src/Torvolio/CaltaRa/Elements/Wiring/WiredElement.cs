@@ -223,10 +223,10 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			{
 				// Erasing this element, or removing a child, deletes all its wires; adding a child
 				// rebuilds them.
-				if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified ||
-					eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)
+				if (eventArgs.Description == BaseObjectEventDescription.RemovedChild ||
+					eventArgs.Description == BaseObjectEventDescription.Erased)
 					DeleteWire(null);
-				if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
+				if (eventArgs.Description == BaseObjectEventDescription.AddedChild)
 					UpdateWiring(null);
 			}
 			catch (Exception ex)
@@ -254,8 +254,8 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				{
 					if (eventArgs.Description == BaseObjectEventDescription.Scaled ||
 						eventArgs.Description == BaseObjectEventDescription.Transformed ||
-						eventArgs.Description == BaseObjectEventDescription.ObjectTransformed ||
-						eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
+						eventArgs.Description == BaseObjectEventDescription.TransformedWire ||
+						eventArgs.Description == BaseObjectEventDescription.TransformedChildren)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						// This element is taken out of the view manager while its wiring changes
@@ -264,22 +264,22 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 						UpdateWiring(wiredElement);
 						objectDocument.ViewManInsert(this, false);
 					}
-					if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified)
+					if (eventArgs.Description == BaseObjectEventDescription.AddedChild)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						objectDocument.ViewManRemove(this, false);
 						AddWiredElement(wiredElement, false);
 						objectDocument.ViewManInsert(this, false);
 					}
-					if (eventArgs.Description == BaseObjectEventDescription.ChildElementModified ||
-						eventArgs.Description == BaseObjectEventDescription.ObjectDeleted)
+					if (eventArgs.Description == BaseObjectEventDescription.RemovedChild ||
+						eventArgs.Description == BaseObjectEventDescription.Erased)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						objectDocument.ViewManRemove(this, false);
 						RemoveWiredElement(wiredElement, false);
 						objectDocument.ViewManInsert(this, false);
 					}
-					if (eventArgs.Description == BaseObjectEventDescription.ASSOCIATED_CHANGED)
+					if (eventArgs.Description == BaseObjectEventDescription.ExchangedReference)
 					{
 						disabledViewMans = Document.DisableAllViewMans(ViewManUpdateFlags);
 						objectDocument.ViewManRemove(this, false);
