@@ -158,7 +158,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
                     // Listeners are only told about the update after the results have been
                     // recomputed.
-                    data.InvokeEvent(DialogDataEventType.AppliedToData, null, EventArgs.Empty);
+                    data.InvokeEvent(DialogDataEventType.UpdateDialog, null, EventArgs.Empty);
                     updateDialogDataResult = UpdateDialogDataResult.DataValidated;
                 }
                 else
@@ -363,6 +363,7 @@ namespace Torvolio.PlugIns.SolarPlants
             this.solarYieldDropDownButton.Name = "solarYieldDropDownButton";
             this.solarYieldDropDownButton.SplitButton = false;
             this.solarYieldDropDownButton.UseVisualStyleBackColor = true;
+            this.solarYieldDropDownButton.SolarYieldChanged += OnYieldDataChanged;
             // 
             // lblYieldUnit
             // 
@@ -378,6 +379,7 @@ namespace Torvolio.PlugIns.SolarPlants
             this.numRegionalSolarYield.MaxValue = 1E+07D;
             this.numRegionalSolarYield.Name = "numRegionalSolarYield";
             this.numRegionalSolarYield.ValueType = NumericValueType.KWhPerKWp;
+            this.numRegionalSolarYield.ValueChanged += OnDialogPageChanged;
             // 
             // lblRegionalSolarYield
             // 
@@ -426,6 +428,7 @@ namespace Torvolio.PlugIns.SolarPlants
             this.numInverterEfficiency.MaxValue = 1D;
             this.numInverterEfficiency.Name = "numInverterEfficiency";
             this.numInverterEfficiency.ValueType = NumericValueType.Ratio;
+            this.numInverterEfficiency.ValueChanged += OnDialogPageChanged;
             // 
             // numCommonLosses
             // 
@@ -435,6 +438,7 @@ namespace Torvolio.PlugIns.SolarPlants
             this.numCommonLosses.MaxValue = 1D;
             this.numCommonLosses.Name = "numCommonLosses";
             this.numCommonLosses.ValueType = NumericValueType.Ratio;
+            this.numCommonLosses.ValueChanged += OnDialogPageChanged;
             // 
             // lblCommonLosses
             // 
@@ -457,6 +461,7 @@ namespace Torvolio.PlugIns.SolarPlants
             this.cboLocale.FormattingEnabled = true;
             resources.ApplyResources(this.cboLocale, "cboLocale");
             this.cboLocale.Name = "cboLocale";
+            this.cboLocale.SelectedIndexChanged += OnLocaleChanged;
             // 
             // SolarResultParameterPage
             // 

@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using Torvolio.CaltaRa.Elements;
 using Torvolio.CyCore;
 using Torvolio.CyCore.Tools;
+using Torvolio.CyGUI.Base;
 using Torvolio.PlugIns.SolarPlants.Flat;
 using Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard;
 using Torvolio.CyMath;
@@ -48,15 +49,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
         {
             ProgramWindow.Run(window =>
             {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
-                window.InvokeToolClickEvent("New2DView");
-                Document doc = CyApp.ActiveDocument;
-                window.InvokeToolClickEvent(RoofCategory);
-                window.InvokeToolClickEvent(InsertRoof);
-                Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
-                ProgramWindow.Answering("OK", () => Assert.Equal(Tool.Result.Done, ProgramWindow.Point(10, 8)));
-
+                Document doc = NewDocumentWithRoof(window);
                 window.InvokeToolClickEvent(OnRoof);
                 window.InvokeToolClickEvent(OnRoofHow);
                 // a click beside the roof places nothing, and the tool goes on
@@ -78,6 +71,67 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 Assert.Equal(count.ToString(), modules);
                 Assert.Equal((count * 300.0).ToString("0.00"), peak);
                 Assert.True(double.Parse(energy) > 0);
+            });
+        }
+
+        /// <summary>A new document with a hipped roof over a 10 m x 8 m plan (the roof category's "Insert roof shape", its
+        /// rectangle).</summary>
+        static Document NewDocumentWithRoof(MDIParent window)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            // building elements are drawn in a plan view (the new document's own view is a thermal bridge detail)
+            window.InvokeToolClickEvent("New2DView");
+            window.InvokeToolClickEvent(RoofCategory);
+            window.InvokeToolClickEvent(InsertRoof);
+            Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
+            ProgramWindow.Answering("OK", () => Assert.Equal(Tool.Result.Done, ProgramWindow.Point(10, 8)));
+            return CyApp.ActiveDocument;
+        }
+
+        /// <summary>Modules on a roof; in the evaluation dialog the user chooses its parameters page: the regional
+        /// yield shows 1100 kWh/kWp, the German feed-in tariff of the solar configuration is chosen. A word typed in
+        /// the yield field (Tab to leave it) keeps 1100; 550 typed halves the energy a year on the results page, and
+        /// the reimbursement a year is that energy at the tariff's first level (0.127 EUR/kWh up to 10 kWp).</summary>
+        [Fact]
+        public void ParametersPageTakesTheRegionalYieldIntoTheResults()
+        {
+            ProgramWindow.Run(window =>
+            {
+                NewDocumentWithRoof(window);
+                window.InvokeToolClickEvent(OnRoof);
+                window.InvokeToolClickEvent(OnRoofHow);
+                ProgramWindow.Point(5, 1.5);
+                string[] yield = null, word = null;
+                string locale = null, energyBefore = null, energyAfter = null, reimbursement = null;
+                ProgramWindow.Answering(form =>
+                {
+                    energyBefore = Shown(form, "numEnergyPerYear");
+                    CyDialogPageContainer pages = ProgramWindow.AllControls(form).OfType<CyDialogPageContainer>().Single();
+                    CyPageNode results = pages.SelectedPageNode;
+                    pages.SelectedPageNode = pages.PageNodes.Cast<CyPageNode>().Single(n => n.DialogPage is SolarResultParameterPage);
+                    Control editor = ProgramWindow.AllControls(form).Single(c => c.Name == "numRegionalSolarYield");
+                    TextBox field = ProgramWindow.AllControls(editor).OfType<TextBox>().Single();
+                    Func<string[]> shown = () => new[] { field.Text, ProgramWindow.AllControls(editor).Single(c => c.Name == "lblUnit").Text };
+                    yield = shown();
+                    locale = ProgramWindow.AllControls(form).Single(c => c.Name == "cboLocale").Text;
+                    foreach (string typed in new[] { "abc", "550" })
+                    {
+                        field.Focus();
+                        field.Text = typed;
+                        ProgramWindow.Key(field, Keys.Tab);
+                        word = word ?? shown();
+                    }
+                    pages.SelectedPageNode = results;
+                    energyAfter = Shown(form, "numEnergyPerYear");
+                    reimbursement = Shown(form, "numReimbursementPerYear");
+                    return ProgramWindow.Confirm(form);
+                }, () => window.InvokeToolClickEvent(Evaluation));
+
+                Assert.Equal(new[] { "1100", "kWh/kWp" }, yield);
+                Assert.Equal("Germany", locale);
+                Assert.Equal(yield, word);
+                Assert.Equal(double.Parse(energyBefore) / 2, double.Parse(energyAfter), 2);
+                Assert.Equal(double.Parse(energyAfter) / 1000 * 0.127, double.Parse(reimbursement), 2);
             });
         }
 

@@ -1128,7 +1128,10 @@ namespace Torvolio.PrilaZo
                             desc = new UnitDescription(0, "WattHour", "Wh", 1d, 2);
                             break;
                         case UnitType.KWhPerKWp:
-                            desc = new UnitDescription(0, "kWh/kWp", "kWh/kWp", 1d, 0);
+                            // yields in Wh/kWp (the solar result's scale: 1100000 is 1100 kWh/kWp), presented in kWh/kWp
+                            m_Units[(int)unitType].Descriptions.Add(new UnitDescription(1, "kWh/kWp", "kWh/kWp", 0.001d, 0));
+                            m_Units[(int)unitType].SetPresentationDescription((byte)1);
+                            desc = new UnitDescription(0, "Wh/kWp", "Wh/kWp", 1d, 0);
                             break;
                         case UnitType.Unknown:
                         default:

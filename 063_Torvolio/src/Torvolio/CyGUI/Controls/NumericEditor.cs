@@ -614,8 +614,8 @@ namespace Torvolio.CyGUI.Controls
 
 					if (parseResult != TextCalculatorResult.Success)
 					{
-						// Set to previous value
-						currentValue = this.currentValue;
+						// Set to previous value (presented, as the text is: it is converted below)
+						currentValue = this.unit.GetPresentationValue(this.currentValue);
 					}
 				}
 			}
