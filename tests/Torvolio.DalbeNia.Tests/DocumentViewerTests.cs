@@ -18,6 +18,32 @@ namespace Torvolio.DalbeNia.Tests
         static IEnumerable<UltraTreeNode> Below(UltraTreeNode node) =>
             node.Nodes.Cast<UltraTreeNode>().SelectMany(child => new[] { child }.Concat(Below(child)));
 
+        static UltraTree Tree(DocumentViewer viewer) =>
+            (UltraTree)typeof(DocumentViewer).GetField("tree", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(viewer);
+
+        /// <summary>A node of the document made active and the explorer's tool clicked: on its toolbar, else in the
+        /// tree's context menu; the forms it opens are answered with OK, or with the button <paramref name="answer"/>
+        /// picks.</summary>
+        static void Click(DocumentViewer viewer, Document doc, object tag, string key, System.Func<System.Windows.Forms.Form, System.Windows.Forms.Button> answer = null)
+        {
+            UltraTree tree = Tree(viewer);
+            tree.ActiveNode = new[] { tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc) }
+                .SelectMany(n => new[] { n }.Concat(Below(n))).First(n => n.Tag == tag);
+            System.Windows.Forms.Application.DoEvents();
+            ToolStripItem item = ProgramWindow.AllControls(viewer).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
+                .FirstOrDefault(i => i.Tag is ToolBase t && t.Key == key && i.Available);
+            if (item == null)
+            {
+                tree.ContextMenuStrip.Show(tree, System.Drawing.Point.Empty);
+                item = tree.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Tag is ToolBase t && t.Key == key);
+                tree.ContextMenuStrip.Close();
+            }
+            if (answer == null)
+                ProgramWindow.Answering("OK", item.PerformClick);
+            else
+                ProgramWindow.Answering(answer, item.PerformClick);
+        }
+
         /// <summary>A document of File/New is listed in the window's document viewer: its node holds the building,
         /// its story and the story's foil, and the document's shell foil.</summary>
         [Fact]
@@ -54,23 +80,9 @@ namespace Torvolio.DalbeNia.Tests
                 BEnvironment env = AECManager.GetEnvironment(doc);
                 BBuilding building = env.Buildings.Cast<BBuilding>().Single();
                 DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
-                UltraTree tree = (UltraTree)typeof(DocumentViewer).GetField("tree", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(viewer);
+                UltraTree tree = Tree(viewer);
                 System.Func<UltraTreeNode> docNode = () => tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc);
-                // a node made active and the explorer's tool clicked: on its toolbar, else in the tree's context menu
-                System.Action<object, string> click = (tag, key) =>
-                {
-                    tree.ActiveNode = Below(docNode()).First(n => n.Tag == tag);
-                    System.Windows.Forms.Application.DoEvents();
-                    ToolStripItem item = ProgramWindow.AllControls(viewer).OfType<ToolStrip>().SelectMany(s => s.Items.Cast<ToolStripItem>())
-                        .FirstOrDefault(i => i.Tag is ToolBase t && t.Key == key && i.Available);
-                    if (item == null)
-                    {
-                        tree.ContextMenuStrip.Show(tree, System.Drawing.Point.Empty);
-                        item = tree.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Tag is ToolBase t && t.Key == key);
-                        tree.ContextMenuStrip.Close();
-                    }
-                    ProgramWindow.Answering("OK", item.PerformClick);
-                };
+                System.Action<object, string> click = (tag, key) => Click(viewer, doc, tag, key);
                 click(building, "NewStoryAbove");
                 click(building, "NewStoryAbove");
                 Assert.Equal(3, building.Stories.Count);
@@ -85,6 +97,89 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Empty(foils.Where(foil => doc.DocumentGroup.BaseObjectList.Contains(foil)));
                 Assert.DoesNotContain(story, Below(docNode()).Select(node => node.Tag));
                 Assert.Equal(new[] { building }, env.Buildings.Cast<BBuilding>());
+            });
+        }
+
+        /// <summary>The explorer's Delete on a second building (New building on the document): the environment keeps
+        /// the first, and the document holds neither the building's story nor its foils.</summary>
+        [Fact]
+        public void DeletingABuildingInTheExplorerTakesItsStoriesAndFoilsOut()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BEnvironment env = AECManager.GetEnvironment(doc);
+                BBuilding first = env.Buildings.Cast<BBuilding>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, doc, "NewBuilding");
+                BBuilding building = env.Buildings.Cast<BBuilding>().Single(b => b != first);
+                BStory story = building.Stories.Cast<BStory>().Single();
+                List<BFoil> foils = story.Foils.BaseObjectList.Cast<BFoil>().ToList();
+                Assert.NotEmpty(foils);
+
+                Click(viewer, doc, building, "Delete");
+                Assert.Equal(new[] { first }, env.Buildings.Cast<BBuilding>());
+                Assert.Null(doc.FindBaseObjectByGuid(building.ObjectGuid));
+                Assert.Null(doc.FindBaseObjectByGuid(story.ObjectGuid));
+                Assert.Empty(foils.Where(foil => doc.DocumentGroup.BaseObjectList.Contains(foil)));
+            });
+        }
+
+        /// <summary>Undo after the explorer's Delete on a story: the story is back in its building at its place,
+        /// with its foils in the document and its node in the tree.</summary>
+        [Fact]
+        public void UndoAfterDeletingAStoryInTheExplorerPutsItBackInItsBuilding()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BBuilding building = AECManager.GetEnvironment(doc).Buildings.Cast<BBuilding>().Single();
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                Click(viewer, doc, building, "NewStoryAbove");
+                List<BStory> stories = building.Stories.Cast<BStory>().ToList();
+                BStory story = stories[0];
+                List<BFoil> foils = story.Foils.BaseObjectList.Cast<BFoil>().ToList();
+                Click(viewer, doc, story, "Delete");
+                Assert.Equal(new[] { stories[1] }, building.Stories.Cast<BStory>());
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Same(story, doc.FindBaseObjectByGuid(story.ObjectGuid));
+                Assert.Equal(stories, building.Stories.Cast<BStory>());
+                Assert.NotEmpty(foils);
+                Assert.All(foils, foil => Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>()));
+                Assert.Contains(story, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+            });
+        }
+
+        /// <summary>A building renamed in its properties (the explorer's Properties) and the renaming undone: the
+        /// environment's building has its old name again; a name field left empty is a harmless mistake that the
+        /// same undo takes back.</summary>
+        [Fact]
+        public void UndoAfterRenamingABuildingBringsItsOldNameBack()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                Document doc = Application.ActiveDocument;
+                BEnvironment env = AECManager.GetEnvironment(doc);
+                BBuilding building = env.Buildings.Cast<BBuilding>().Single();
+                string name = building.Props.ObjectName;
+                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
+                // the user types the new name over the old one in the dialog and confirms
+                Click(viewer, doc, building, "Properties", form =>
+                {
+                    System.Windows.Forms.TextBox field = ProgramWindow.AllControls(form).OfType<System.Windows.Forms.TextBox>().FirstOrDefault(t => t.Text == name);
+                    if (field != null)
+                        field.Text = "Renamed house";
+                    return ProgramWindow.Confirm(form);
+                });
+                Assert.Equal("Renamed house", env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(name, env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
+                Assert.Equal(name, env.CurrentBuilding.Props.ObjectName);
             });
         }
     }

@@ -294,7 +294,7 @@ namespace Torvolio.DalbeNia
 				}
 				#endregion
 			}
-			else if (args.Description == BaseObjectEventDescription.ObjectAdded)
+			else if (args.Description == BaseObjectEventDescription.ObjectAdded || args.Description == BaseObjectEventDescription.ObjectUndoInserted) // the document's undo insert
 			{
 				#region ObjectAdded
 				BBuilding build = args.Sender as BBuilding;

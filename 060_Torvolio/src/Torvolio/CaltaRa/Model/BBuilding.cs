@@ -203,6 +203,7 @@ namespace Torvolio.CaltaRa.Model
             case BaseObjectEventDescription.obedUndoDelete:
             case BaseObjectEventDescription.obedUndoAdd:
             case BaseObjectEventDescription.obedReorderedChildrenRemoved:
+            case BaseObjectEventDescription.ObjectDocRemoved: // the document's removal of the building
             {
                 // Undo of add or delete first removes all stories without undo, and then the
                 // restored building reinserts its own stories.

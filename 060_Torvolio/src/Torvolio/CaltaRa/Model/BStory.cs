@@ -979,6 +979,7 @@ namespace Torvolio.CaltaRa.Model
 					break;
 				}
 				case BaseObjectEventDescription.Restored:
+				case BaseObjectEventDescription.ObjectUndoInserted: // the document's undo insert of the storey
 				{
 					this.reinsertFoils = true;
 					break;
