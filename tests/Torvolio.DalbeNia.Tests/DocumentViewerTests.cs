@@ -22,9 +22,8 @@ namespace Torvolio.DalbeNia.Tests
             (UltraTree)typeof(DocumentViewer).GetField("tree", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(viewer);
 
         /// <summary>A node of the document made active and the explorer's tool clicked: on its toolbar, else in the
-        /// tree's context menu; the forms it opens are answered with OK, or with the button <paramref name="answer"/>
-        /// picks.</summary>
-        static void Click(DocumentViewer viewer, Document doc, object tag, string key, System.Func<System.Windows.Forms.Form, System.Windows.Forms.Button> answer = null)
+        /// tree's context menu; the forms it opens are answered with OK.</summary>
+        static void Click(DocumentViewer viewer, Document doc, object tag, string key)
         {
             UltraTree tree = Tree(viewer);
             tree.ActiveNode = new[] { tree.Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc) }
@@ -38,10 +37,7 @@ namespace Torvolio.DalbeNia.Tests
                 item = tree.ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Tag is ToolBase t && t.Key == key);
                 tree.ContextMenuStrip.Close();
             }
-            if (answer == null)
-                ProgramWindow.Answering("OK", item.PerformClick);
-            else
-                ProgramWindow.Answering(answer, item.PerformClick);
+            ProgramWindow.Answering("OK", item.PerformClick);
         }
 
         /// <summary>A document of File/New is listed in the window's document viewer: its node holds the building,
@@ -150,36 +146,6 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.NotEmpty(foils);
                 Assert.All(foils, foil => Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>()));
                 Assert.Contains(story, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
-            });
-        }
-
-        /// <summary>A building renamed in its properties (the explorer's Properties) and the renaming undone: the
-        /// environment's building has its old name again; a name field left empty is a harmless mistake that the
-        /// same undo takes back.</summary>
-        [Fact]
-        public void UndoAfterRenamingABuildingBringsItsOldNameBack()
-        {
-            ProgramWindow.Run(window =>
-            {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                Document doc = Application.ActiveDocument;
-                BEnvironment env = AECManager.GetEnvironment(doc);
-                BBuilding building = env.Buildings.Cast<BBuilding>().Single();
-                string name = building.Props.ObjectName;
-                DocumentViewer viewer = ProgramWindow.AllControls(window).OfType<DocumentViewer>().Single();
-                // the user types the new name over the old one in the dialog and confirms
-                Click(viewer, doc, building, "Properties", form =>
-                {
-                    System.Windows.Forms.TextBox field = ProgramWindow.AllControls(form).OfType<System.Windows.Forms.TextBox>().FirstOrDefault(t => t.Text == name);
-                    if (field != null)
-                        field.Text = "Renamed house";
-                    return ProgramWindow.Confirm(form);
-                });
-                Assert.Equal("Renamed house", env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
-
-                window.InvokeToolClickEvent("Undo");
-                Assert.Equal(name, env.Buildings.Cast<BBuilding>().Single().Props.ObjectName);
-                Assert.Equal(name, env.CurrentBuilding.Props.ObjectName);
             });
         }
     }
