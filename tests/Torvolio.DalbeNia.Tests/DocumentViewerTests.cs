@@ -97,7 +97,7 @@ namespace Torvolio.DalbeNia.Tests
         }
 
         /// <summary>The explorer's Delete on a second building (New building on the document): the environment keeps
-        /// the first, and the document holds neither the building's story nor its foils.</summary>
+        /// the first, and the document holds neither the building's story nor its foils; Undo brings them back.</summary>
         [Fact]
         public void DeletingABuildingInTheExplorerTakesItsStoriesAndFoilsOut()
         {
@@ -119,11 +119,16 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.Null(doc.FindBaseObjectByGuid(building.ObjectGuid));
                 Assert.Null(doc.FindBaseObjectByGuid(story.ObjectGuid));
                 Assert.Empty(foils.Where(foil => doc.DocumentGroup.BaseObjectList.Contains(foil)));
+
+                window.InvokeToolClickEvent("Undo");
+                Assert.Equal(new[] { first, building }, env.Buildings.Cast<BBuilding>());
+                Assert.Same(story, doc.FindBaseObjectByGuid(story.ObjectGuid));
+                Assert.All(foils, foil => Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>()));
             });
         }
 
         /// <summary>Undo after the explorer's Delete on a story: the story is back in its building at its place,
-        /// with its foils in the document and its node in the tree.</summary>
+        /// with its foils in the document and its node in the tree; Redo takes it out of both again.</summary>
         [Fact]
         public void UndoAfterDeletingAStoryInTheExplorerPutsItBackInItsBuilding()
         {
@@ -146,6 +151,10 @@ namespace Torvolio.DalbeNia.Tests
                 Assert.NotEmpty(foils);
                 Assert.All(foils, foil => Assert.Contains(foil, doc.DocumentGroup.BaseObjectList.Cast<BFoil>()));
                 Assert.Contains(story, Below(Tree(viewer).Nodes.Cast<UltraTreeNode>().Single(n => n.Tag == doc)).Select(node => node.Tag));
+
+                window.InvokeToolClickEvent("Redo");
+                Assert.Equal(new[] { stories[1] }, building.Stories.Cast<BStory>());
+                Assert.Empty(foils.Where(foil => doc.DocumentGroup.BaseObjectList.Contains(foil)));
             });
         }
     }

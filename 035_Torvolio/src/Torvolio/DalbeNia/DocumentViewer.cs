@@ -247,7 +247,7 @@ namespace Torvolio.DalbeNia
 				}
 				#endregion
 			}
-			else if (args.Description == BaseObjectEventDescription.ObjectRemoved)
+			else if (args.Description == BaseObjectEventDescription.ObjectRemoved || args.Description == BaseObjectEventDescription.ObjectUndoRemoved) // the document's undo removal
 			{
 				#region ObjectRemoved
 				BBuilding oldBuild = args.Sender as BBuilding;

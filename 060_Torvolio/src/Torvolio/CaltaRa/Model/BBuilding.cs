@@ -216,6 +216,7 @@ namespace Torvolio.CaltaRa.Model
                 break;
             }
             case BaseObjectEventDescription.obedReorderedChildrenAdded:
+            case BaseObjectEventDescription.ObjectUndoInserted: // the document's undo insert of the building
                 this.UndoEventHandler(eventArgs);
                 break;
             }

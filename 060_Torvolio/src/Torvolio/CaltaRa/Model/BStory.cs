@@ -973,6 +973,7 @@ namespace Torvolio.CaltaRa.Model
 				case BaseObjectEventDescription.Removed:
 				case BaseObjectEventDescription.Cut:
 				case BaseObjectEventDescription.ObjectDocRemoved: // the document's removal of the storey
+				case BaseObjectEventDescription.ObjectUndoRemoved: // and its undo removal
 				{
 					// Removing or cutting the storey also takes its layers out, without undo.
 					this.RemoveAllFoils(Document.UndoMode.None);
