@@ -34,7 +34,8 @@ namespace Torvolio.CyCore
 		public RemoveObjectsEventArgs(Document document, BaseObjectCollList objects, bool reactive, bool isUndo, RemoveType type)
 		{
 			this.document = document;
-			this.objects = objects;
+			// the event that only brackets a delete (DisableClipping) names no objects: its handlers read none
+			this.objects = objects ?? new BaseObjectCollList();
 			this.reactive = reactive;
 			this.isUndo = isUndo;
 			this.type = type;
