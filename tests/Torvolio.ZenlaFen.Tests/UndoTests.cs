@@ -15,8 +15,8 @@ namespace Torvolio.ZenlaFen.Tests
     {
         /// <summary>Four walls of a closed room drawn in a plan view ("Multi two points" of the wall tool), taken
         /// by a selection rectangle and deleted with the Delete tool: Undo brings the four back where they were,
-        /// each joined to its two neighbours again, and Redo deletes them again. (Undo with nothing left to undo
-        /// does nothing.)</summary>
+        /// each joined to its two neighbours again, and Redo deletes them again (a second Redo, with nothing left to
+        /// redo, does nothing).</summary>
         [Fact]
         public void DeletedWallsComeBackWithUndoAndGoAgainWithRedo()
         {
@@ -27,9 +27,6 @@ namespace Torvolio.ZenlaFen.Tests
                 System.Windows.Forms.Application.DoEvents();
                 View2D view = (View2D)window.ActiveMdiChild;
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
-                while (CyApp.ActiveDocument.DocUndoManager.CanDoUndo())
-                    window.InvokeToolClickEvent("Undo");
-                window.InvokeToolClickEvent("Undo");
 
                 UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
@@ -61,6 +58,8 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Equal(lines.OrderBy(l => l), back.Select(Line).OrderBy(l => l));
                 Assert.All(back, wall => Assert.Equal(2, wall.intersectedWalls.Count));
 
+                window.InvokeToolClickEvent("Redo");
+                Assert.Empty(Walls(view));
                 window.InvokeToolClickEvent("Redo");
                 Assert.Empty(Walls(view));
             });
