@@ -295,6 +295,18 @@ namespace Torvolio.CyCore
 
 		public virtual FoilUpdateResult InitializeRemove(BaseObjectCollList objects, Document.UndoMode undoMode)
 		{
+			// The objects of this foil go into the document's open undo entry (deleted), as they do
+			// for a transformation.
+			if (undoMode == Document.UndoMode.CreateItem && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
+			{
+				foreach (IBaseObject item in objects)
+				{
+					if (item is BaseObject baseObject && baseObject.Foil == this)
+					{
+						this.Document.DocUndoManager.AddElement(baseObject);
+					}
+				}
+			}
 			return this.BeginUpdate(objects);
 		}
 
