@@ -73,7 +73,7 @@ namespace Torvolio.CyCore
 
 		[NonSerialized]
 		protected Document objectDocument;
-		protected Guid objectGuid;
+		protected internal Guid objectGuid;
 		[NonSerialized]
 		protected BFoil objectFoil;
 		[NonSerialized]
@@ -154,14 +154,14 @@ namespace Torvolio.CyCore
 		}
 
 		/// <summary>
-		/// The copy gets a new identity and no foil, group or selection; it shares the source's
-		/// document and copies its properties objects.
+		/// The copy keeps the source's identity (the undo copy; Clone gives a new one) and gets no foil,
+		/// group or selection; it shares the source's document and copies its properties objects.
 		/// </summary>
 		protected BaseObject(BaseObject source)
 			: base(source)
 		{
 			this.objectDocument = source.objectDocument;
-			this.objectGuid = Guid.NewGuid();
+			this.objectGuid = source.objectGuid;
 			this.drawingPriority = source.drawingPriority;
 			this.transformation = new Transform3D(source.transformation);
 			this.objectViewSpecific = source.objectViewSpecific;
@@ -1439,7 +1439,7 @@ namespace Torvolio.CyCore
 		#region cloning / serialization
 
 		/// <summary>
-		/// A copy made by the type's copy constructor (TypeName(TypeName source)).
+		/// A copy made by the type's copy constructor (TypeName(TypeName source)), with a new identity.
 		/// </summary>
 		public virtual object Clone()
 		{
@@ -1449,7 +1449,9 @@ namespace Torvolio.CyCore
 			{
 				throw new NotSupportedException(this.GetType().FullName + " has no copy constructor.");
 			}
-			return copyConstructor.Invoke(new object[] { this });
+			BaseObject clone = (BaseObject)copyConstructor.Invoke(new object[] { this });
+			clone.objectGuid = Guid.NewGuid();
+			return clone;
 		}
 
 		/// <summary>

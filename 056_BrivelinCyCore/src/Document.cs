@@ -5053,6 +5053,9 @@ namespace Torvolio.CyCore
 
 					if (clone != null)
 					{
+						// A Clone that is only the copy constructor keeps the original's identity.
+						if (clone.ObjectGuid == currentItem.ObjectGuid)
+							clone.objectGuid = Guid.NewGuid();
 						clone.Tag = currentItem;
 						int index = clonedList.Add(clone);
 					}

@@ -65,6 +65,58 @@ namespace Torvolio.ZenlaFen.Tests
             });
         }
 
+        /// <summary>A wall drawn in a plan view gets a new height as its properties dialog gives it on OK
+        /// (InitializeUpdate, ApplyDataToObject of the dialog's edited data, FinalizeUpdate): Undo gives the old height
+        /// back (the undo copy keeps the wall's identity, by which Undo finds the wall). The window's multi copy tool
+        /// still makes a wall of its own identity.</summary>
+        [Fact]
+        public void PropertyChangeOfAWallIsUndoneAndACopyGetsItsOwnIdentity()
+        {
+            ProgramWindow.Run(window =>
+            {
+                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+                window.InvokeToolClickEvent("New2DView");
+                System.Windows.Forms.Application.DoEvents();
+                View2D view = (View2D)window.ActiveMdiChild;
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+
+                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+                Vector3 p1 = map.DCtoWC(new System.Drawing.Point(100, 100)), p2 = map.DCtoWC(new System.Drawing.Point(300, 100));
+                ProgramWindow.Point(p1.x, p1.y);
+                ProgramWindow.Point(p2.x, p2.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Walls(view).Single();
+                double height = wall.Props.Height;
+
+                bool suspended = wall.InitializeUpdate();
+                System.Collections.IList data = wall.GetDataFromObject(true);
+                Torvolio.CaltaRa.Elements.Wall.BaseWallProperties props = data.OfType<Torvolio.CaltaRa.Elements.Wall.BaseWallProperties>().Single();
+                props.Height = height + 0.5;
+                props.Changed = true; // as the dialog's page marks its edited data
+                Assert.True(wall.ApplyDataToObject(data, null));
+                wall.FinalizeUpdate(suspended);
+                Assert.Equal(height + 0.5, Walls(view).Single().Props.Height, 6);
+
+                window.InvokeToolClickEvent("Undo");
+                BaseWall undone = Walls(view).Single();
+                Assert.Equal(wall.ObjectGuid, undone.ObjectGuid);
+                Assert.Equal(height, undone.Props.Height, 6);
+
+                CyApp.ActiveDocument.SelectObject(undone, true);
+                window.InvokeToolClickEvent("MultiCopySelection");
+                Vector3 p3 = map.DCtoWC(new System.Drawing.Point(100, 200));
+                ProgramWindow.Point(p1.x, p1.y);
+                ProgramWindow.Point(p3.x, p3.y);
+                List<BaseWall> walls = Walls(view);
+                Assert.Equal(2, walls.Count);
+                Assert.NotEqual(walls[0].ObjectGuid, walls[1].ObjectGuid);
+            });
+        }
+
         static List<BaseWall> Walls(View2D view)
         {
             return view.ActiveFoil.BaseObjectList.Cast<object>().OfType<BaseWall>().ToList();
