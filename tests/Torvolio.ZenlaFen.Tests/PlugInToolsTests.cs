@@ -31,7 +31,11 @@ namespace Torvolio.ZenlaFen.Tests
                 UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
                 Assert.Equal("RoofToolRect", Start(window, toolbars, "Roof", "Insert roof shape"));
                 Assert.Equal("TerrainFormHillToolRect", Start(window, toolbars, "Terrain", "Hill"));
-                // the wall category tool itself starts its chosen kind of wall
+                // the wall category tool itself starts its chosen kind of wall, drawn the way last chosen (here "Two
+                // points": a how tool of another tool, clicked before, leaves none of the wall's chosen)
+                Start(window, toolbars, "Constructional parts", "Wall tool");
+                window.InvokeToolClickEvent(toolbars.Toolbars["How"].Tools.Cast<ToolBase>()
+                    .First(t => t.SharedProps.Caption == "Two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 Assert.Equal("WallTool", Start(window, toolbars, "Constructional parts", "Wall tool"));
                 Assert.Equal("SolidToolOnePoint", Start(window, toolbars, "Solid constructions", "Box"));
 
