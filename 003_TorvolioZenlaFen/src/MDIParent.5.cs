@@ -626,7 +626,7 @@ namespace Torvolio.ZenlaFen
             try
             {
                 viewerPipe = new ManagedPipe("CyViewerTransfer",
-                    ManagedPipe.ManagedPipeType.MessageBased, ManagedPipe.BlockingMode.ServerBlocking, 4096);
+                    ManagedPipe.ManagedPipeType.MessageType, ManagedPipe.BlockingMode.Wait, 4096);
                 viewerPipe.Open();
 
                 // Serves one client at a time: wait for it, read one message, disconnect, repeat.

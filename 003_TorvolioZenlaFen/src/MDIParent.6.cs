@@ -687,7 +687,7 @@ namespace Torvolio.ZenlaFen
             IOManager.WriteFavPaths(cyCfgCat);
 
             //DockManager
-            string fileString = System.IO.Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true), "DockManager.xml");
+            string fileString = System.IO.Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.User, true), "DockManager.xml");
         }
 
         private void SaveToolbars(CyConfigCategory cyCfgCat)

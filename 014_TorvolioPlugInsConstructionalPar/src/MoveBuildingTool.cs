@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					else
 					{
                         // Standard cursor to select reference point
-                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
+                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.longCross);
                     }
 				}
 			}

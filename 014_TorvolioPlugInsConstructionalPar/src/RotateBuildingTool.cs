@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					else
 					{
 						// Standard cursor to select reference point
-                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
+                        this.cursor = new CursorStandard(this, CursorStandard.CursorType.longCross);
                     }
 
                     // In pick mode the options control is created only once the reference point

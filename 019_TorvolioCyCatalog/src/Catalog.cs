@@ -1278,7 +1278,7 @@ namespace Torvolio.CyCatalog
       for (var i = 0; i < pathlist.Count; i++)
       {
         PathListItem pathListItem = pathlist[i];
-        if ( pathListItem.LocationType != PathLocation.HiddenPath )
+        if ( pathListItem.LocationType != PathLocation.InvalidPath )
         {
           ButtonTool sharedSubTool ;
           // Menu entry keys are the menu key plus the list index, e.g. "Objects0", "Objects2".
@@ -2046,13 +2046,13 @@ namespace Torvolio.CyCatalog
       {
         // Only this error code is logged. The message box is shown for every Win32Exception.
         if (e.ErrorCode == -2147467259)
-					Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.ExceptionCaught);
+					Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.Exception);
         MessageBox.Show(e.Message);
       }
       catch (Exception e)
       {
 		    MessageBox.Show(e.Message);
-				Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.ExceptionCaught);
+				Logging.Log(this, "ShowProducerInformation", e.Message, LoggingType.Exception);
 		  }
 		}
 

@@ -57,6 +57,11 @@ namespace Torvolio.PlugIns.SolarPlants
         /// </summary>
         WindLoadProfile = 50,
         #endregion
+
+        #region NoValidStandardDistance
+
+        NoValidStandardDistance = 64,
+        #endregion
     }
     #endregion
 

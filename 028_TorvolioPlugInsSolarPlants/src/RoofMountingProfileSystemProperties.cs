@@ -709,7 +709,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				// Flags the plant when its maximum anchor span is shorter than one rafter gap.
 				if (plant.PlantProps.MountingData.MaxAnchorDistanceHori < rafterDistance)
 				{
-					InvalidFlags += (int)(InvalidFlags.RafterDistance);
+					InvalidFlags += (int)(InvalidFlags.NoValidStandardDistance);
 				}
 			}
 		}

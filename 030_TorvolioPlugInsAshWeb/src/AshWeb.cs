@@ -91,15 +91,15 @@ namespace Torvolio.PlugIns.AshWeb
 
 			// The count is queried again on every pass, so the service is asked for it once per
 			// item plus once more.
-			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.Settings); i++)
+			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.Custom); i++)
 			{
-				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.Settings, i);
+				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.Custom, i);
 				// A None ID marks a slot with no action, and it is skipped without creating an
 				// entry.
-				if (menuId == AshInet2Api64.AinetMenuID.Seperator)
+				if (menuId == AshInet2Api64.AinetMenuID.None)
 					continue;
 
-				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.Settings, i);
+				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.Custom, i);
 
 				var plugInMenuEntry = new PlugInMenuEntry(this, Marshal.PtrToStringUni(menuText),
 					MenuCategories.Information,
@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.AshWeb
 
 				_plugInMenuItem.Add(plugInMenuEntry.Key, menuId);
 
-				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.Settings, i);
+				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.Custom, i);
 				if (menuIcon != IntPtr.Zero)
 				{
 					// The icon is converted to a Bitmap before DestroyIcon, because the Icon from
@@ -125,12 +125,12 @@ namespace Torvolio.PlugIns.AshWeb
 			}
 
 			var firstInGroup = true;
-			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.MyPelmerel); i++)
+			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.DeferredCustom); i++)
 			{
-				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.MyPelmerel, i);
+				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.DeferredCustom, i);
 				// In the deferred list, None acts as a separator, so the next real item starts a
 				// new group.
-				if (menuId == AshInet2Api64.AinetMenuID.Seperator)
+				if (menuId == AshInet2Api64.AinetMenuID.None)
 				{
 					firstInGroup = true;
 					continue;
@@ -147,12 +147,12 @@ namespace Torvolio.PlugIns.AshWeb
 					FirstInGroup = firstInGroup
 				};
 
-				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.MyPelmerel, i);
+				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.DeferredCustom, i);
 
 				deferredMenuItemEntry.Text = Marshal.PtrToStringUni(menuText);
 				AshInet2Api64.ainet_FreeWideString(menuText);
 
-				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.MyPelmerel, i);
+				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.DeferredCustom, i);
 				if (menuIcon != IntPtr.Zero)
 				{
 					var bitmap = Icon.FromHandle(menuIcon);
@@ -171,13 +171,13 @@ namespace Torvolio.PlugIns.AshWeb
 				firstInGroup = false;
 			}
 
-			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.Help); i++)
+			for (var i = 0; i < AshInet2Api64.ainet_GetMenuItemsCount(AshInet2Api64.AinetMenuType.ReportsAndLinks); i++)
 			{
-				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.Help, i);
-				if (menuId == AshInet2Api64.AinetMenuID.Seperator)
+				var menuId = AshInet2Api64.ainet_GetMenuItemsID(AshInet2Api64.AinetMenuType.ReportsAndLinks, i);
+				if (menuId == AshInet2Api64.AinetMenuID.None)
 					continue;
 
-				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.Help, i);
+				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.ReportsAndLinks, i);
 
 				var plugInEntry = new PlugInMenuEntry(this, Marshal.PtrToStringUni(menuText),
 					MenuCategories.Help,
@@ -188,7 +188,7 @@ namespace Torvolio.PlugIns.AshWeb
 
 				_plugInMenuItem.Add(plugInEntry.Key, menuId);
 
-				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.Help, i);
+				var menuIcon = AshInet2Api64.ainet_GetMenuItemsImage(AshInet2Api64.AinetMenuType.ReportsAndLinks, i);
 				if (menuIcon != IntPtr.Zero)
 				{
 					var bitmap = Icon.FromHandle(menuIcon);
@@ -235,7 +235,7 @@ namespace Torvolio.PlugIns.AshWeb
 			// items.
 			if (_deferredMenuItem.ContainsKey(guid) &&
 			    AshInet2Api64.ainet_ProcessMenuItem(Torvolio.CyCore.Application.MDIForm.Handle, (int)_deferredMenuItem[guid]) ==
-			    AshInet2Api64.AinetResult.Ok)
+			    AshInet2Api64.AinetResult.Succeess)
 				Torvolio.CyCore.Application.MDIForm.Close();
 		}
 

@@ -627,11 +627,11 @@ namespace evrilix.ListLabel14
 		/// Function for setting the zoom mode.
 		/// </summary>
 		/// <param name="zoomMode">New zoom mode to be set.</param>
-		/// <param name="value">Additional value. It represents the zoom factor (in %) for zoom mode Percentage. For other modes, this parameter is ignored.</param>
+		/// <param name="value">Additional value. It represents the zoom factor (in %) for zoom mode PercentZoomFactor. For other modes, this parameter is ignored.</param>
 		public void SetZoom(LlZoomMode zoomMode, double value)
 		{
 			// If we're dealing with a real zoom factor, first, calculate the real value.
-			if (zoomMode == LlZoomMode.Percentage)
+			if (zoomMode == LlZoomMode.PercentZoomFactor)
 			{
 				// Emulate the old behaviour (max 3000%)
 				if (value > 30)
@@ -662,7 +662,7 @@ namespace evrilix.ListLabel14
 		{
 			// Returns the current zoom level of the preview control, also for LlZoomMode.PercentZoomFactor.
 			int currentZoom = SendMessage(Handle, 1033u, 0, (int)zoomMode);
-			if (zoomMode == LlZoomMode.Percentage)
+			if (zoomMode == LlZoomMode.PercentZoomFactor)
 			{
 				// Inverse of SetZoom, so a reply of 250 returns 2.5. Other modes return the raw
 				// integer.

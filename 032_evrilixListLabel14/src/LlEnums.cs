@@ -63,7 +63,8 @@ namespace evrilix.ListLabel14
 		/// <summary>
 		/// 1/1000 Millimeter.
 		/// </summary>
-		Millimeter_1_1000 = 6
+		Millimeter_1_1000 = 6,
+		SystemDefault = 8
 
 	} ;
 
@@ -200,7 +201,8 @@ namespace evrilix.ListLabel14
 		/// <summary>
 		/// The argument value provides the new percentage.
 		/// </summary>
-		Percentage = 1
+		Percentage = 1,
+		PercentZoomFactor = 2
 	}
 
 	/// <summary>

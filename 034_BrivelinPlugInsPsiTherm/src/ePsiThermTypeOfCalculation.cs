@@ -8,6 +8,7 @@ namespace Brivelin.PlugIns.PsiTherm
   {
     psiValue,
     psiValueWallSole,
-    fValue
+    fValue,
+    psivalue
   }
 }

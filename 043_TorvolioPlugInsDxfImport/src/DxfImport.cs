@@ -479,7 +479,7 @@ namespace Torvolio.PlugIns.DxfImport
         {
             restrictToWorkingPlane = false;
             this.objectToScale = objectToScale;
-            cursor = new CursorStandard(this, CursorStandard.CursorType.RubberLine);
+            cursor = new CursorStandard(this, CursorStandard.CursorType.Scale);
         }
 
         protected override Tool.Result TransferPoint(Vector3 point)

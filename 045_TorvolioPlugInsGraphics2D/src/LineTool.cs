@@ -32,7 +32,7 @@ public class LineTool : ToolTwoPoints
 		{
 			lineProperties = new Line2DProperties(typeof(BaseLine));
 		}
-		cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
+		cursor = new CursorStandard(this, CursorStandard.CursorType.Pencil);
 	}
 
 	protected override Result TransferPoint(Vector3 point)

@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				}
 				else
 				{
-					this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
+					this.cursor = new CursorStandard(this, CursorStandard.CursorType.eCross);
 				}
 				// convexHull can be null when no story outline and no element outline exists; this
 				// loop then throws.

@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 
                 this.CalculateBoundingContours();
 
-                this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
+                this.cursor = new CursorStandard(this, CursorStandard.CursorType.ArrowSmall);
             }
         }
 

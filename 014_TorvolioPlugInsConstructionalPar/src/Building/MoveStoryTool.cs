@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 }
                 else
                 {
-                    this.cursor = new CursorStandard(this, CursorStandard.CursorType.CrossWire);
+                    this.cursor = new CursorStandard(this, CursorStandard.CursorType.Arrow);
                 }
             }
         }

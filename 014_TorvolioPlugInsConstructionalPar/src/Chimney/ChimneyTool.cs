@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
             if (cStandard != null)
             {
-                cStandard.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                cStandard.TypeOfCursor = CursorStandard.CursorType.Cursor3D;
                 cStandard.Lines3DClear();
                 cStandard.Cursor3D = cursoringObject.GetVisualizationObject();
 

@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Cursors
                 // Moves the copy so its centre sits on the mouse point; the stored contour itself
                 // is never moved.
                 poly.Translate(point - poly.GetCenter());
-                cursorType = CursorType.None;
+                cursorType = CursorType.ccrNone;
                 Lines3DAddPoly(poly);
                 // Lines3D already holds world positions, so the base draw gets a zero offset.
                 base.Draw(graphics, viewMap, new Vector3());

@@ -17,7 +17,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 	public class WindowConstructionCursor: CursorStandard   {
 
 		public WindowConstructionCursor(Tool Tool) 
-			: base(Tool, CursorType.CrossWire)   {
+			: base(Tool, CursorType.Object)   {
 		}
 		public override void Draw3D(IViewMapGeo viewMap, Vector3 point)   {
 			if(visuObject == null)

@@ -188,7 +188,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             if (this.InsertionWall == null || !ValidPosition)
             {
                 windowCursor.Lines3DClear();
-                windowCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                windowCursor.TypeOfCursor = CursorStandard.CursorType.Wire;
                 if (this.InsertionWall != null)
                 {
                     FormCursor = System.Windows.Forms.Cursors.No;    
@@ -223,7 +223,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                 windowPolys.Rotate(Vector3.zeroVector, Vector3.unitZ, wc.RefNormalRotationZ);
             }
 
-            windowCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+            windowCursor.TypeOfCursor = CursorStandard.CursorType.Standard;
             windowCursor.Lines3DClear();
             if (windowPolys != null)
             {

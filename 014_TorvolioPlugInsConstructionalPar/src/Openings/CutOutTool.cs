@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                             // so the outline follows the wall direction.
                             polys.Rotate(Vector3.zeroVector, Vector3.unitZ, baseCutOut.RefNormalRotationZ);
                         }
-                        cutOutCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                        cutOutCursor.TypeOfCursor = CursorStandard.CursorType.Standard;
                         cutOutCursor.Lines3DClear();
                         if (polys != null)
                         {

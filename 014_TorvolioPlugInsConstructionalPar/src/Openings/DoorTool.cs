@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             if (InsertionWall == null || !ValidPosition)
             {
                 myCursor.Lines3DClear();
-                myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                myCursor.TypeOfCursor = CursorStandard.CursorType.Plus;
                 FormCursor = InsertionWall == null ? System.Windows.Forms.Cursors.Default : System.Windows.Forms.Cursors.No;
                 return;
             }
@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 polys.Rotate(Vector3.zeroVector, Vector3.unitZ, door.RefNormalRotationZ);
             }
 
-            myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+            myCursor.TypeOfCursor = CursorStandard.CursorType.Cross;
             myCursor.Lines3DClear();
             if (polys != null)
             {

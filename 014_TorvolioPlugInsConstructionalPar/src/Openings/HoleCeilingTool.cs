@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             if (insertionCeiling == null)
             {
                 myCursor.Lines3DClear();
-                myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                myCursor.TypeOfCursor = CursorStandard.CursorType.Plus;
                 return;
             }
 
@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 polys.Rotate(Vector3.zeroVector, Vector3.unitX, hole.RefNormalRotationXY);
             }
 
-            myCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+            myCursor.TypeOfCursor = CursorStandard.CursorType.Cross;
             myCursor.Lines3DClear();
             if (polys != null)
             {

@@ -22,7 +22,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         #region Konstruktor
 
         public HoleCursor(Tool Tool)
-            : base(Tool, CursorType.CrossWire)
+            : base(Tool, CursorType.Plus)
         {
         }
 

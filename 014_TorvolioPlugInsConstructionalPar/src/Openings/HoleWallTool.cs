@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			if (this.InsertionWall == null || !this.ValidPosition)
 			{
 				windowCursor.Lines3DClear();
-				windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.None;
+				windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.NotAllowedCursor;
 				if (this.InsertionWall != null)
 				{
 					this.FormCursor = System.Windows.Forms.Cursors.No;
@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				// hole.
 				solidLines3D.Rotate(CyMath.Vector3.zeroVector, CyMath.Vector3.unitZ, hole.RefNormalRotationZ);
 			}
-			windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.CrossWire;
+			windowCursor.TypeOfCursor = Torvolio.CyCore.Cursors.CursorStandard.CursorType.AutomaticCursorTransformation;
 			windowCursor.Lines3DClear();
 			if (solidLines3D != null)
 			{

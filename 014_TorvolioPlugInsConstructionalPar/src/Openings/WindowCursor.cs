@@ -21,7 +21,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
     public class WindowCursor : CursorStandard
     {
         public WindowCursor(Tool Tool)
-            : base(Tool, CursorType.CrossWire)
+            : base(Tool, CursorType.CreateObject)
         { }
 
         /// <summary>

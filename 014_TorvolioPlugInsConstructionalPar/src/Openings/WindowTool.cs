@@ -214,7 +214,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     polys.Rotate(Vector3.zeroVector, Vector3.unitZ, cursoredWindow.RefNormalRotationZ);
                 }
 
-                wCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                wCursor.TypeOfCursor = CursorStandard.CursorType.normal;
                 wCursor.Lines3DClear();
 
                 if (polys != null)
@@ -226,14 +226,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             {
                 wCursor.Lines3DClear();
 
-                wCursor.TypeOfCursor = CursorStandard.CursorType.None;
+                wCursor.TypeOfCursor = CursorStandard.CursorType.no;
                 this.FormCursor = System.Windows.Forms.Cursors.No;
             }
             else
             {
                 wCursor.Lines3DClear();
 
-                wCursor.TypeOfCursor = CursorStandard.CursorType.None;
+                wCursor.TypeOfCursor = CursorStandard.CursorType.no;
                 FormCursor = System.Windows.Forms.Cursors.Default;
             }
             

@@ -177,7 +177,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			if( cur != null )
 			{
 				// This is a no-op unless the cursor is a CursorStandard.
-				cur.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+				cur.TypeOfCursor = CursorStandard.CursorType.Crosshair;
 				cur.Lines3DClear();
 
 				// show cursor also in ViewPlan

@@ -15,7 +15,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
     public class DirectionWallTool : ChooseWallTool
     {
         public DirectionWallTool(Document doc, BFoil foil, string undoText) :
-            base(doc, foil, undoText, ChooseType.Wall)
+            base(doc, foil, undoText, ChooseType.WALL)
         {
             exclusivityMode = ExclusiveMode.None;
         }

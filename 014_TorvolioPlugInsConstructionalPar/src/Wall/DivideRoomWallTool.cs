@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // TwoPointsSequenced keeps the last point as the next start.
             if (Count == 2)
             {
-                if (cursorType == WallTool.CursorType.TwoPoints)
+                if (cursorType == WallTool.CursorType.OnePoint)
                     Count = 0;
                 if (cursorType == WallTool.CursorType.TwoPointsSequenced)
                 {

@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         private readonly bool hasToolControlHint;
 
         public ExtendWallTool(Document doc, BFoil foil, string undoText, bool showOptionsControl)
-            : base(doc, foil, undoText, ChooseType.Wall)
+            : base(doc, foil, undoText, ChooseType.AllTypes)
         {
             exclusivityMode = ExclusiveMode.Exclusive;
             hasToolControlHint = showOptionsControl;

@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		protected Poly2 w2Edges = new Poly2();
 		protected BaseObjectCollList allWalls = new BaseObjectCollList();
 
-		public IntersectWallTool(Document doc, BFoil foil, string undoText) : base(doc, foil, undoText, ChooseType.Wall)
+		public IntersectWallTool(Document doc, BFoil foil, string undoText) : base(doc, foil, undoText, ChooseType.Both)
 		{
 			exclusivityMode = Tool.ExclusiveMode.Exclusive;
 		}

@@ -38,7 +38,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             /// <summary>
             /// Each second clicked point continues after the first clicked point, then first and second, etc. Press ESC to end this behavior.
             /// </summary>
-            TwoPointsSequenced
+            TwoPointsSequenced,
+
+            /// <summary>
+            /// The same as TwoPoints: DivideRoomWallTool.cs (014) starts over after two points under this name in
+            /// the block that WallTool.cs (014, TransferPoint) writes under TwoPoints.
+            /// </summary>
+            OnePoint = TwoPoints
         }
 
         /// <summary>

@@ -54,6 +54,7 @@ namespace Torvolio.CySolid.Csg
 		/// Plane type.
 		/// </summary>
 		Plane,
+		TreeArrangement,
 		/// <summary>
 		/// Complex type.
 		/// A complex solid is defined by its faces.

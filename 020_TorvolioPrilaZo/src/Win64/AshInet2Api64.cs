@@ -47,7 +47,8 @@ namespace Torvolio.PrilaZo.Win64
 			NoLangPack,
 			RestartApplication,
 			True,
-			False
+			False,
+			Succeess
 		};
 
 		public enum AinetMenuID
@@ -64,14 +65,18 @@ namespace Torvolio.PrilaZo.Win64
 			PelmerelSupport,
 			PelmerelOnlineUpgrades,
 			PelmerelOnlineUpdates,
-			InetRegister
+			InetRegister,
+			None
 		};
 
 		public enum AinetMenuType
 		{
 			Settings = 0,
 			MyPelmerel,
-			Help
+			Help,
+			Custom,
+			DeferredCustom,
+			ReportsAndLinks
 		};
 		#endregion
  

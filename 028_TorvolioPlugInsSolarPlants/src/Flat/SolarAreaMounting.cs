@@ -20,7 +20,9 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 	public enum eProfileMountingType
 	{
 		horizontal,
-		vertical
+		vertical,
+		lengthwise,
+		Standard
 	}
 
 	/// <summary>

@@ -20,7 +20,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 	/// </summary>
 	public class SolarPlantCursor : CursorStandard
 	{
-		public SolarPlantCursor(Torvolio.CyCore.Tools.Tool tool) : base(tool, CursorType.None)
+		public SolarPlantCursor(Torvolio.CyCore.Tools.Tool tool) : base(tool, CursorType.User)
 		{
 		}
 

@@ -354,7 +354,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
       if (InsertionRoofCrease == null || !ValidPosition)
       {
         sCursor.Lines3DClear();
-        sCursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+        sCursor.TypeOfCursor = CursorStandard.CursorType.Curs_Standard;
         if (InsertionRoofCrease != null)
         {
           FormCursor = Cursors.No;

@@ -13,7 +13,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 	/// </summary>
 	public class RoofWindowCursor : CursorStandard
 	{
-		public RoofWindowCursor(Tool Tool) : base(Tool, CursorType.None)
+		public RoofWindowCursor(Tool Tool) : base(Tool, CursorType.eNotPossible)
 		{
 		}
 	

@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			if ((InsertionRoofCrease == null) || !this.ValidPosition)
 			{
 				wc.Lines3DClear();
-				wc.TypeOfCursor = CursorStandard.CursorType.None;
+				wc.TypeOfCursor = CursorStandard.CursorType.NoDraw;
 
 				if (InsertionRoofCrease != null)
 					FormCursor = Cursors.No;
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 					oplist.Rotate(Vector3.zeroVector, Vector3.unitZ, opening.RefNormalRotationZ);
 				}
 
-				wc.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+				wc.TypeOfCursor = CursorStandard.CursorType.Normal;
 				wc.Lines3DClear();
 
 				if (oplist != null)

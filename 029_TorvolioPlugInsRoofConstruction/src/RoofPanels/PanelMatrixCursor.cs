@@ -16,7 +16,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
     /// </summary>
     public class PanelMatrixCursor : CursorStandard
     {
-        public PanelMatrixCursor(Tool tool) : base(tool, CursorType.CrossWire)
+        public PanelMatrixCursor(Tool tool) : base(tool, CursorType.Shown)
         {
         }
 

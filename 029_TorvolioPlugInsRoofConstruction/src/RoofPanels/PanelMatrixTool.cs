@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             if (InsertionRoofCrease == null || !ValidPosition)
             {
                 cursor.Lines3DClear();
-                cursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+                cursor.TypeOfCursor = CursorStandard.CursorType.Shown;
                 if (InsertionRoofCrease != null)
                     FormCursor = Cursors.No;
                 else
@@ -235,7 +235,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             polys.Rotate(Vector3.zeroVector, Vector3.unitX, rotXY);
             polys.Rotate(Vector3.zeroVector, Vector3.unitZ, rotZ);
 
-            cursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+            cursor.TypeOfCursor = CursorStandard.CursorType.Alpha;
             cursor.Lines3DClear();
             cursor.Lines3DAddPolys(polys);
         }

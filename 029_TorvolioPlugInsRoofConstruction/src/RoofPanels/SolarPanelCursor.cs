@@ -15,7 +15,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 	{
 		// ======= construction =======
 
-		public SolarPanelCursor(CyCore.Tools.Tool tool) : base(tool, CursorType.CrossWire)
+		public SolarPanelCursor(CyCore.Tools.Tool tool) : base(tool, CursorType.Standard)
 		{
 		}
 		

@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             if (this.InsertionRoofCrease == null || !ValidPosition)
             {
                 cursor.Lines3DClear();
-                cursor.TypeOfCursor = CursorStandard.CursorType.None;
+                cursor.TypeOfCursor = CursorStandard.CursorType.eNotPossible;
                 if (this.InsertionRoofCrease != null)
                 {
                     FormCursor = Cursors.No;
@@ -155,7 +155,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 polys.Rotate(Vector3.zeroVector, Vector3.unitZ, cursoringObject.RefNormalRotationZ);
             }
 
-            cursor.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+            cursor.TypeOfCursor = CursorStandard.CursorType.eOk;
             cursor.Lines3DClear();
             if (polys != null)
             {

@@ -119,9 +119,9 @@ namespace evrilix.ListLabel14.Dom
         /// </summary>
         protected override void InitializeList()
         {
-            // With the Unknown type the list is left as it is, not even cleared, because there is no
+            // With the None type the list is left as it is, not even cleared, because there is no
             // cell class to build.
-            if (cellType == ListLabelDomEnumCrosstabCellType.Unknown)
+            if (cellType == ListLabelDomEnumCrosstabCellType.None)
                 return;
             Clear();
 

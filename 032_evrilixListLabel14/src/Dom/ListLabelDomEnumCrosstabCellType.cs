@@ -11,6 +11,7 @@ namespace evrilix.ListLabel14.Dom
 	{
 		Unknown = 0,
 		GroupLabel,
-		SumLabel
+		SumLabel,
+		None
 	}
 }

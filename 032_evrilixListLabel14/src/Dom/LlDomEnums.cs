@@ -64,7 +64,8 @@ namespace evrilix.ListLabel14.Dom
 		/// <summary>
 		/// Do not initialize the printer driver when starting a report (calling <see cref="LlPrintSelectFileDom"/>).
 		/// </summary>
-		NoPrinterInitialization = 0x04000000 // 67108864
+		NoPrinterInitialization = 0x04000000, // 67108864
+		OpenWithNoError = 0x10000000
 	}
 
 	/// <summary>

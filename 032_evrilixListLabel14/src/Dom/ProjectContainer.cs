@@ -59,7 +59,7 @@ namespace evrilix.ListLabel14.Dom
 		public void Open(String projectFile, LlDomFileMode fileMode, LlDomAccessMode accessMode, bool ignoreErrors)
 		{
 			// ignoreErrors maps to the OpenWithNoError flag; false passes no extra flag.
-			Open(projectFile, fileMode, accessMode, (ignoreErrors ? LlDomSettings.IgnoreErrors :  0));
+			Open(projectFile, fileMode, accessMode, (ignoreErrors ? LlDomSettings.OpenWithNoError :  0));
 		}
 
 		public void Open(String projectFile, LlDomFileMode fileMode, LlDomAccessMode accessMode, LlDomSettings settings)

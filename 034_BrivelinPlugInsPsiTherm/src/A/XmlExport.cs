@@ -429,7 +429,7 @@ namespace A
 
 
             XmlNode psiValues = xmlDoc.CreateElement("resultspsivalues");
-            if (foil.PsiProps.CalcType == ePsiThermTypeOfCalculation.psiValue)
+            if (foil.PsiProps.CalcType == ePsiThermTypeOfCalculation.psivalue)
             {
                 // With multi-temperature psi calculation only "psilenght" is written below,
                 // because no single psi result is exported in that case.
@@ -533,7 +533,7 @@ namespace A
                 AddElement(boundaryNode, "type", boundary.Typ);
                 // A multi-temperature psi calculation has no single heat flow per boundary, so a
                 // fixed text is written instead of a number.
-                if ((foil.PsiProps.CalcType == ePsiThermTypeOfCalculation.psiValue) && foil.PsiProps.CalcWithMultiTemp)
+                if ((foil.PsiProps.CalcType == ePsiThermTypeOfCalculation.psivalue) && foil.PsiProps.CalcWithMultiTemp)
                 {
                     AddElement(boundaryNode, "heatflow", "nicht ermittelt");
                 }

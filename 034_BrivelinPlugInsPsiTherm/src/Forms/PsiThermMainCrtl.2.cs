@@ -2036,7 +2036,7 @@ namespace Brivelin.PlugIns.PsiTherm.Forms
             this.listLabel1.PhantomSpace = 8203;
             this.listLabel1.PreviewControl = null;
             this.listLabel1.Printerless = false;
-            this.listLabel1.Unit = evrilix.ListLabel14.LlUnits.SysDefault;
+            this.listLabel1.Unit = evrilix.ListLabel14.LlUnits.SystemDefault;
             this.listLabel1.UseHardwareCopiesForLabels = false;
             this.listLabel1.UseTableSchemaForDesignMode = false;
             // 

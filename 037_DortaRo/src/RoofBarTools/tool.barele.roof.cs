@@ -158,7 +158,7 @@ namespace RoofBarTools
                 this.stepCount = 0;
                 // Flags are set to empty before the new value, as everywhere in these tools, so
                 // the cursor sees a full replace rather than a merge.
-                this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
+                this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
                 this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.barEle | Cursor3dUniversalFlags.crosswire;
 
                 // Copied before transforming so the world polygon currSurfacePoly is left
@@ -211,7 +211,7 @@ namespace RoofBarTools
                 {
                     this.SetReferencePlane(point);
 
-                    this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
+                    this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
                     this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.crosswire;
 
                     // GetPlaneNextStep may change the step count through ref.
@@ -276,7 +276,7 @@ namespace RoofBarTools
 
             this.Poly.Points.Clear();
 
-            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
+            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
             this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.surfaceUnderCursor;
 
             this.Referenceplane = null;

@@ -269,7 +269,7 @@ namespace TorvolioObjectScaling
 		{
 			if (initWithDefaults) {
 				CyDialogDefaultsEventArgs ev = new CyDialogDefaultsEventArgs();
-				ev.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.PlugIn, this)];
+				ev.ConfigCategory = GlobalConfig.Categories[GlobalConfig.GetCategoryName(CyConfigCategoryType.ObjectConvert, this)];
 				ReadDefaults(ev);
 				// This runs after ReadDefaults, so a stored DiffuseFactor is always replaced by
 				// 1.0 here. With 1.0, convertObject skips the diffuse change even when

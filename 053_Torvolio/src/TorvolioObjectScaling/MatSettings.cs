@@ -29,7 +29,7 @@ namespace TorvolioObjectScaling {
 
 			args.ConfigCategory =
 				GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-					CyConfigCategoryType.PlugIn, this)];
+					CyConfigCategoryType.GlobalPlugInSettings, this)];
 			ReadDefaults(args);
 		}
 		#endregion

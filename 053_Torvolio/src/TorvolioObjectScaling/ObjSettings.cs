@@ -37,7 +37,7 @@ namespace TorvolioObjectScaling {
 
 			args.ConfigCategory =
 				GlobalConfig.Categories[GlobalConfig.GetCategoryName(
-					CyConfigCategoryType.PlugIn, this)];
+					CyConfigCategoryType.GlobalPlugInSettings, this)];
 			// ReadDefaults is virtual and runs while the object is being built. Its result is
 			// ignored, so a missing category simply keeps the field defaults.
 			ReadDefaults(args);

@@ -574,10 +574,10 @@ namespace Torvolio.CyCore.Graphics3D
                 if( serializationContext.CurrentWriter is DocumentWriter ) {
                     DocumentWriter docWriter = serializationContext.CurrentWriter as DocumentWriter;
                     FileEmbeddingType writingType = (FileEmbeddingType)docWriter.WriterOptions["FileEmbedding"];
-                    if( writingType == FileEmbeddingType.Always ) {
+                    if( writingType == FileEmbeddingType.All ) {
                         doWriteFile = true;
                     }
-                    else if( writingType == FileEmbeddingType.Never ) {
+                    else if( writingType == FileEmbeddingType.None ) {
                         doWriteFile = false;
                     }
                     else if( writingType == FileEmbeddingType.OnlyIfNotLocal ) {

@@ -28,7 +28,7 @@ public class SolidCursor : CursorStandard, ISnapableCursor {
     /// the element from.
     /// </param>
     public SolidCursor(Tool tool, IList propsList)
-        : base(tool, CursorType.CrossWire) {
+        : base(tool, CursorType.Cross) {
         // The first entry decides whether the cursor is a construction or a subtraction, so an
         // empty list is rejected.
         if (propsList == null || propsList.Count == 0) {

@@ -40,11 +40,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       CursorStandard cs = base.cursor as CursorStandard;
       if (null == cs)
       {
-        base.cursor = new CursorStandard (this, CursorStandard.CursorType.RubberLine);
+        base.cursor = new CursorStandard (this, CursorStandard.CursorType.LineCenter);
       }
       else
       {
-        cs.TypeOfCursor = CursorStandard.CursorType.RubberLine;
+        cs.TypeOfCursor = CursorStandard.CursorType.LineCenter;
       }
     }
 

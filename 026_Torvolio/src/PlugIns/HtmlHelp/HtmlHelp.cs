@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.HtmlHelp
             }
             else // use default internal config
             {
-                config = new CyConfig(Resources.Strings.strHtmlHelpFilename, false, CyConfigStorageType.AppPath);
+                config = new CyConfig(Resources.Strings.strHtmlHelpFilename, false, CyConfigStorageType.EmbeddedResource);
             }
 
             // Parse reads entry images relative to this path, so it must be set before the

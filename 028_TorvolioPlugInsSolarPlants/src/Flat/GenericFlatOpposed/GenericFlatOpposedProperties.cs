@@ -533,7 +533,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
 			{
 				case eProfileMountingType.horizontal:
 					return ProfileFileH;
-				case eProfileMountingType.vertical:
+				case eProfileMountingType.lengthwise:
 					// Only horizontal mounting has a profile, so lengthwise returns null like
 					// unknown values.
 					return null;

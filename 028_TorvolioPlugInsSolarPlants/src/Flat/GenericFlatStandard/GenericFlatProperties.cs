@@ -399,7 +399,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
         public string GetProfileFile(eProfileMountingType direction)
         {
             // Only the standard mounting type has a profile.
-            if (direction != eProfileMountingType.horizontal)
+            if (direction != eProfileMountingType.Standard)
                 return null;
 
             return ProfileFileH;

@@ -541,7 +541,7 @@ namespace DortaRo.Elements.SlabElements
         }
         else if (viewMan is ViewManSection)
         {
-          bool isManuall = Brivelin.PrilaZo.FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical);
+          bool isManuall = Brivelin.PrilaZo.FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.Manual);
 
           Brivelin.AECPlus.AECEventArgs args = new Brivelin.AECPlus.AECEventArgs(viewMan, Brivelin.AECPlus.eAECEventArgsDescription.Slab);
           // A handler may supply the section line style through args.returnedData; otherwise

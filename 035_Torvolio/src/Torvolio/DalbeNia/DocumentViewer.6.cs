@@ -488,7 +488,7 @@ namespace Torvolio.DalbeNia
                     viewNode = parentNode.Nodes.Add(key, document.DocumentName + Document.docNameViewNameSeperator + bview.ViewName);
                 }
 			} catch (System.Exception ex) {
-				Logging.Log(null, "InsertViewNode", ex, LoggingType.ExceptionCaught);
+				Logging.Log(null, "InsertViewNode", ex, LoggingType.Exception);
 				return;
 			}
             if (viewNode != null)
@@ -535,7 +535,7 @@ namespace Torvolio.DalbeNia
                     NewNode = parentNode.Nodes.Add(key, viewCategory.ViewCategoryName);
                 }
 			} catch (System.Exception ex) {
-				Logging.Log(null, "InsertViewCategoryNode", ex, LoggingType.ExceptionCaught);
+				Logging.Log(null, "InsertViewCategoryNode", ex, LoggingType.Exception);
 				return;
 			}
             if (NewNode != null)

@@ -394,21 +394,21 @@ namespace FenviVan.MelvaTix.IxreTia
 		{
 			switch(t)
 			{
-				case RoofCladdingType.Trapeze:
+				case RoofCladdingType.RCT_Trapezprofile:
 				{
 					mTrapezCladding.Create = true;
 					mCorrugatedSheetCladding.Create = false;
                     mStandingSeamCladding.Create = false;
 					break;
 				}
-				case RoofCladdingType.CorrugatedSheet:
+				case RoofCladdingType.RCT_ProfiledSteelSheet:
 				{
 					mTrapezCladding.Create = false;
 					mCorrugatedSheetCladding.Create = true;
                     mStandingSeamCladding.Create = false;
 					break;
 				}
-                case RoofCladdingType.StandingSeam:
+                case RoofCladdingType.RCT_StandingSeam:
                     {
                         mTrapezCladding.Create = false;
                         mCorrugatedSheetCladding.Create = false;

@@ -187,7 +187,9 @@ namespace FenviVan.MelvaTix.IxreTia
 	public enum eSectionType
 	{
 		eLeft,
-		eRight
+		eRight,
+		Left,
+		Right
 	}
 
 	/// <summary>

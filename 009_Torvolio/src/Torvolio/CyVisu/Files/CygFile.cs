@@ -1221,7 +1221,7 @@ namespace Torvolio.CyVisu.Files {
 		/// <param name="includeTextures">Gibt an, ob die Texturen übernommen werden oder nicht</param>
 		/// <returns>Der erstellte Texture-Chunk</returns>
 		public static FileChunk CreateTextureChunk(ITexture tex, FileEmbeddingType includeTextures) {
-			return CreateTextureChunk(tex, includeTextures, FileTypeCategoryType.None);
+			return CreateTextureChunk(tex, includeTextures, FileTypeCategoryType.Unknown);
 		}
 		/// <summary>
 		/// Erstellt einen Texture-Chunk
@@ -1252,7 +1252,7 @@ namespace Torvolio.CyVisu.Files {
 						} else if (fileTypeCategory == FileTypeCategoryType.PictureInput) {
 							fullPath = IOManager.IOCategories[FileTypeCategoryType.PictureInput].DefaultPaths.GetAbsolutePath(tex.Name);
 						}
-						if (fileTypeCategory == FileTypeCategoryType.None || fullPath == null) {
+						if (fileTypeCategory == FileTypeCategoryType.Unknown || fullPath == null) {
 							fullPath = IOManager.IORegistry[CyFileType.Texture].DefaultPaths.GetAbsolutePath(tex.Name);
 						}
 					}

@@ -699,9 +699,9 @@ namespace Torvolio.CyVisu.Public
 				if (PathListItem.IsRelativePath(fileName))
 				{
 					// this is added for support of custom search paths
-					if ( fileTypeCategory == FileTypeCategoryType.Images )
+					if ( fileTypeCategory == FileTypeCategoryType.Image )
 					{
-						fileName = IOManager.IOCategories[FileTypeCategoryType.Images].DefaultPaths.GetAbsolutePath(fileName);
+						fileName = IOManager.IOCategories[FileTypeCategoryType.Image].DefaultPaths.GetAbsolutePath(fileName);
 					}
 					else if ( fileTypeCategory == FileTypeCategoryType.Texture )
 					{
@@ -737,9 +737,9 @@ namespace Torvolio.CyVisu.Public
 				
 				// try to construct a relative path from the fileName that was found ...
 				String fullFileName = null;
-				if ( fileTypeCategory == FileTypeCategoryType.Images )
+				if ( fileTypeCategory == FileTypeCategoryType.Image )
 				{
-					fullFileName = IOManager.IOCategories[FileTypeCategoryType.Images].DefaultPaths.GetRelativePath(fileName);
+					fullFileName = IOManager.IOCategories[FileTypeCategoryType.Image].DefaultPaths.GetRelativePath(fileName);
 				}
 				else if ( fileTypeCategory == FileTypeCategoryType.Texture )
 				{

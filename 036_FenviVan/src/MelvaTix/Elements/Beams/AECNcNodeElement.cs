@@ -1075,7 +1075,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         string pos = null;
         switch (type)
         {
-          case eBeamPositionType.eTimberPartsList:
+          case eBeamPositionType.eTimberHandCutDescriptionList:
             pos = "TLIST_POS";
             break;
           case eBeamPositionType.eTimberJoineryMachineList:

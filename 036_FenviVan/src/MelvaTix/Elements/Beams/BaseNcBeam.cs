@@ -209,7 +209,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
         #region constructors
         public BeamTrimCutProperties()
-            : base(typeof(BeamTrimCutProperties), (int)eBeamCutType.CutBeam)
+            : base(typeof(BeamTrimCutProperties), (int)eBeamCutType.TrimCut)
         {
 
         }
@@ -276,7 +276,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
                 // Only the trim cut and cut-along types have their own titles; any other subtype
                 // uses the base title.
-                if ((eBeamCutType)SubType == eBeamCutType.CutBeam)
+                if ((eBeamCutType)SubType == eBeamCutType.TrimCut)
                     return ResourceHelper.GetString("strTrimCut");
                 else if ((eBeamCutType)SubType == eBeamCutType.CutAlongBeam)
                     return ResourceHelper.GetString("strCutAlong");

@@ -361,7 +361,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                                     //, die koennen in der gleichen Schicht liegen.
                                     //z.b. DG 02, Sparrenlage aussen, Vollsparren, Zugband doppel-- gleiche Schicht
                                     //ReplacementTPKindTypes.Simple ist default wert bevor das Zugband von der Oberflaeche markiert wird.
-                                    else if (trProp.Type == eReplacementTypes.RoofWindow)
+                                    else if (trProp.Type == eReplacementTypes.Simple)
                                     {
                                         trProps = trProp;
                                         break;

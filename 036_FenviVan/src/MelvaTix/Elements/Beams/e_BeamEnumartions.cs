@@ -11,7 +11,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		/// Cut across the beam or along it.
 		/// </summary>
 		CutBeam,
-		CutAlongBeam
+		CutAlongBeam,
+		TrimCut
 	}
 
 	/// <summary>
@@ -37,7 +38,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
 	public enum eBeamPositionType
 	{
 		eTimberPartsList,
-		eTimberJoineryMachineList
+		eTimberJoineryMachineList,
+		eTimberHandCutDescriptionList
 	}
 
 	/// <summary>
@@ -85,7 +87,8 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		/// <summary>
 		/// Any other NC beam (e.g. the coupling purlins of a solar plant).
 		/// </summary>
-		generic
+		generic,
+		raft
 	}
 
 	/// <summary>

@@ -18,7 +18,8 @@ namespace FenviVan.MelvaTix.Elements.Common
 		copied = 16,
 		removed_CNC = 32,
 		roofAutoPlaced = 64,
-		ManuelDivide_NotFloor = 128
+		ManuelDivide_NotFloor = 128,
+		Manual = 256
 	}
 
 	/// <summary>

@@ -10,6 +10,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		/// </summary>
 		RoofWindow,   
 		Rafter,
-		TiePiece
+		TiePiece,
+		// The default value of a replacement (RoofWindow, the first): 036_FenviVan/src/MelvaTix/Elements/Beams/BeamTrimmerJoint.cs:364
+		// calls Simple "the default value before the tie piece is marked from the surface".
+		Simple = RoofWindow
 	}
 }

@@ -217,7 +217,7 @@ namespace DortaRo.Elements.Pages
         }
         catch(Exception ex)
         {
-          Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
+          Logging.Log(this, ex.StackTrace, LoggingType.Exception);
         }
         result = UpdateDialogDataResult.DataValidated;
       }

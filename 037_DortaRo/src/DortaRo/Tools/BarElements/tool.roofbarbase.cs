@@ -29,7 +29,7 @@ namespace DortaRo.Tools.BarElements
            BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, global::DortaRo.Elements.BarElements.BarBaseProperties barProps) :
            base(doc, foil, undoText, cursor, exclusiveMode, barProps)
         {
-            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
+            this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
             this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.crosswire;
         }
 
@@ -63,7 +63,7 @@ namespace DortaRo.Tools.BarElements
                         // gives world heights.
                         this.currSurfacePoly.Translate(0, 0, shape.GetLevelZ());
 
-                        this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.none;
+                        this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.empty;
                         this.UniversalCursor3D.CursorFlags = Cursor3dUniversalFlags.crosswire;
 
                         // Surface picked means the plane is known at once, so no point is needed.
@@ -89,7 +89,7 @@ namespace DortaRo.Tools.BarElements
             if (crease == null)
                 return null;
 
-            BaseNcBeamProperties beamProp = new BaseNcBeamProperties(new BaseNcBeamProperties(typeof(BeamRafter), eNcBeamTypes.FreeTimber, true), this.mBarProps.Bough);
+            BaseNcBeamProperties beamProp = new BaseNcBeamProperties(new BaseNcBeamProperties(typeof(BeamRafter), eNcBeamTypes.raft, true), this.mBarProps.Bough);
             beamProp.lenXEditable = lenXEditable;
             beamProp.AxisPosture = eAxisPosture.eCenter;
 

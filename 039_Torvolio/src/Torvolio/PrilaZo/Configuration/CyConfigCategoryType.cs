@@ -32,6 +32,8 @@ namespace Torvolio.PrilaZo.Configuration
         ToolOptions,
         TorvolioTool,
         UNDEFINED,
-        UserClient
+        UserClient,
+        GlobalPlugInSettings,
+        ObjectConvert
     }
 }

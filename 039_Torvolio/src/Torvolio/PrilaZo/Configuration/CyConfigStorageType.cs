@@ -7,5 +7,9 @@ namespace Torvolio.PrilaZo.Configuration {
         AllUsersAppData,
         TempPath,
         AppPath,
+        EmbeddedResource,
+        // 078_Torvolio/src/Torvolio/PlugIns/PowerPlan/PowerPlan.cs:261 says that the file of the user's data under
+        // User is in "the user AppData folder".
+        User = LocalUserAppData,
     }
 }

@@ -14,5 +14,14 @@ namespace Torvolio.PrilaZo.IO {
         EmbedUsedTexturesSave,
         External,
         NotCompressed,
+        All,
+        None,
+        LinkFile,
+        EmbedFile,
+        Reference,
+        AllowExternalFile,
+        ForceInternalFile,
+        Embedded,
+        Internal,
     }
 }

@@ -10,6 +10,8 @@ namespace Torvolio.PrilaZo.IO {
         Picture,
         PictureInput,
         None,
+        Unknown,
+        Image,
         Custom = 99,
     }
 }

@@ -19,7 +19,10 @@ namespace Torvolio.PrilaZo.IO
             /// <summary>The server end, taking messages.</summary>
             MessageBased,
             /// <summary>The client end, sending messages.</summary>
-            Client
+            Client,
+            // The same as MessageBased: the viewer pipe of 003_TorvolioZenlaFen/src/MDIParent.5.cs:493 is made with
+            // MessageType where its version 075_TorvolioZenlaFen/src/MDIParent.6.cs:567 has MessageBased.
+            MessageType = MessageBased
         }
 
         /// <summary>How long the end waits for the other one.</summary>
@@ -28,7 +31,10 @@ namespace Torvolio.PrilaZo.IO
             /// <summary>The server waits for a client as long as it takes.</summary>
             ServerBlocking,
             /// <summary>The client fails at once when no server listens.</summary>
-            NoBlocking
+            NoBlocking,
+            // The same as ServerBlocking: the viewer pipe of 003_TorvolioZenlaFen/src/MDIParent.5.cs:493 is made with
+            // Wait where its version 075_TorvolioZenlaFen/src/MDIParent.6.cs:567 has ServerBlocking.
+            Wait = ServerBlocking
         }
 
         /// <summary>How long a client without blocking waits for the server, in milliseconds.</summary>

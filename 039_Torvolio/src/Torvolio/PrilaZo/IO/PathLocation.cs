@@ -9,5 +9,6 @@ namespace Torvolio.PrilaZo.IO {
         HiddenPath,
         /// <summary>An entry that only labels a place, not a path.</summary>
         Location,
+        InvalidPath,
     }
 }

@@ -8,5 +8,6 @@ namespace Torvolio.PrilaZo.Update {
         Upgrade,
         PlugIn,
         AddOn,
+        Normal,
     }
 }

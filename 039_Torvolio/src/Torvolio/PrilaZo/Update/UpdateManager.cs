@@ -1245,7 +1245,7 @@ namespace Torvolio.PrilaZo.Update
 
             foreach ( NewsInfo info in this.mNewsAvailable.News )
             {
-                if ((info == null) || ( info.InfoType == NewsInfoType.Common ) )
+                if ((info == null) || ( info.InfoType == NewsInfoType.Normal ) )
                 {
                     continue;
                 }

@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.StartWizard
         /// </summary>
         public SpecialCladdingData()
         {
-            m_RoofCladdingType = RoofCladdingType.Tile;
+            m_RoofCladdingType = RoofCladdingType.None;
             FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties def = (FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties)Application.BaseProps.FindBaseProperties(typeof(FenviVan.MelvaTix.Elements.Roof.BaseRoofShape), 0);
             FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties shape = new FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties(def);
             m_BeamProps = new BeamDivideProperties(eDivideType.between_variable, typeof(BaseBeamArea), 0);
@@ -154,7 +154,7 @@ namespace Torvolio.PlugIns.StartWizard
             set
             {
                 m_RoofCladdingType = value;
-                if (m_RoofCladdingType == RoofCladdingType.Tile)
+                if (m_RoofCladdingType == RoofCladdingType.None)
                     return;
 
                 FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties def = Application.BaseProps.FindBaseProperties(typeof(FenviVan.MelvaTix.Elements.Roof.BaseRoofShape), 0) as FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties;
@@ -166,7 +166,7 @@ namespace Torvolio.PlugIns.StartWizard
 
                 if (crease != null)
                 {
-                    if (m_RoofCladdingType == RoofCladdingType.Trapeze)
+                    if (m_RoofCladdingType == RoofCladdingType.Trapez)
                     {
                         m_UpperWidth = crease.TrapezCladding.LedgeWidthTop;
                         m_Height = crease.TrapezCladding.LedgeHeight;
@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.StartWizard
                         m_Height = crease.StandingSeamCladding.LedgeHeight;
                         m_SegWidth = crease.StandingSeamCladding.SegmentWidth;
                     }
-                    if (m_RoofCladdingType == RoofCladdingType.CorrugatedSheet)
+                    if (m_RoofCladdingType == RoofCladdingType.Corrugated)
                     {
                         m_Height = crease.CorrugatedSheetCladding.LedgeHeight;
                         m_SegWidth = crease.CorrugatedSheetCladding.LedgeWidth;
@@ -300,10 +300,10 @@ namespace Torvolio.PlugIns.StartWizard
                 m_SegCount = category.GetValue<int>("SegCount", 4);
                 // The cladding type is read before LowerWidth because its default depends on the
                 // type just read.
-                m_RoofCladdingType = category.GetValue<RoofCladdingType>("RoofCladdingType", RoofCladdingType.Tile);
+                m_RoofCladdingType = category.GetValue<RoofCladdingType>("RoofCladdingType", RoofCladdingType.None);
                 m_Height = category.GetValue<double>("Height", 120 * 0.001);
                 m_UpperWidth = category.GetValue<double>("Width", 200 * 0.001);
-                m_LowerWidth = category.GetValue<double>("LowerWidth", m_RoofCladdingType == RoofCladdingType.Trapeze ? 80 * 0.001 : 0.0);
+                m_LowerWidth = category.GetValue<double>("LowerWidth", m_RoofCladdingType == RoofCladdingType.Trapez ? 80 * 0.001 : 0.0);
                 m_SegWidth = category.GetValue<double>("SegWidth", 400 * 0.001);
             }
             // A missing category leaves all current values and reports failure.

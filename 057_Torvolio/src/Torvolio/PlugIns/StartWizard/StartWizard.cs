@@ -1055,9 +1055,9 @@ namespace Torvolio.PlugIns.StartWizard
                     {
                         // At most one cladding kind is switched on, since each flag compares the
                         // same cladding type to a different value.
-                        roofCrease.TrapezCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Trapeze;
-                        roofCrease.StandingSeamCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.StandingSeam;
-                        roofCrease.CorrugatedSheetCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.CorrugatedSheet;
+                        roofCrease.TrapezCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Trapez;
+                        roofCrease.StandingSeamCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Trapezbinder;
+                        roofCrease.CorrugatedSheetCladding.Create = specialCladdingData.RoofCladdingType == RoofCladdingType.Wellblech;
 
                         if (roofCrease.TrapezCladding.Create)
                         {

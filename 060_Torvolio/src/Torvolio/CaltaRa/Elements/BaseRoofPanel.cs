@@ -881,7 +881,7 @@ namespace Torvolio.CaltaRa.Elements
 					}
 					catch (Exception exception)
 					{
-						Logging.Log(null, "ReadRoofPanelChunkFromSceneNode", exception.ToString(), LoggingType.ExceptionCaught);
+						Logging.Log(null, "ReadRoofPanelChunkFromSceneNode", exception.ToString(), LoggingType.Exception);
 					}
 				}
 			}

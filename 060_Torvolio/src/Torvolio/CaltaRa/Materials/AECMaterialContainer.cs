@@ -471,7 +471,7 @@ namespace Torvolio.CaltaRa.Materials
 					{
 						// Textures are embedded in the file rather than referenced from outside,
 						// so the file can be read back on its own.
-						chunk = CygFile.CreateTextureChunk(textureList[i], FileEmbeddingType.Embed);
+						chunk = CygFile.CreateTextureChunk(textureList[i], FileEmbeddingType.Internal);
 						if(chunk != null)
 						{
 							torvolioFile.Chunks.Add(chunk);

@@ -73,7 +73,7 @@ namespace Torvolio.CaltaRa.Materials
                 }
                 else  // nope, standard config location it is
                 {
-                    defaultsConfig = new CyConfig(ResourceHelper.GetString("strMaterialDefaultsFileName"), false, CyConfigStorageType.LocalUserAppData);
+                    defaultsConfig = new CyConfig(ResourceHelper.GetString("strMaterialDefaultsFileName"), false, CyConfigStorageType.User);
                 }
             }
             catch (Exception exc)
@@ -126,7 +126,7 @@ namespace Torvolio.CaltaRa.Materials
                 }
                 else  // nope, standard config location it is
                 {
-                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.LocalUserAppData);
+                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.User);
                 }
             }
             catch (Exception exc)
@@ -162,7 +162,7 @@ namespace Torvolio.CaltaRa.Materials
                 }
                 else  // nope, standard config location it is
                 {
-                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.LocalUserAppData);
+                    databaseConfig = new CyConfig(ResourceHelper.GetString("strMaterialDatabaseFileName"), false, CyConfigStorageType.User);
                 }
             }
             catch (Exception exc)

@@ -797,7 +797,7 @@ namespace Torvolio.CyGUI.Base {
 				}
 			} catch(Exception safeException) {
 				// A failure during Apply is logged and not rethrown, so the dialog stays usable.
-				Logging.Log(this, "btnApply_Click", safeException.Message, LoggingType.Error);
+				Logging.Log(this, "btnApply_Click", safeException.Message, LoggingType.Exception);
 			}
 		}
 		

@@ -635,7 +635,7 @@ namespace Torvolio.CyGUI.Drawing
 			}
 			catch (Exception e)
 			{
-				Logging.Log(this, "CreateFontInternally", e, LoggingType.Error);
+				Logging.Log(this, "CreateFontInternally", e, LoggingType.Exception);
 				return null;
 			}
 		}

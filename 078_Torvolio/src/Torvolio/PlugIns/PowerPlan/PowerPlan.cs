@@ -228,7 +228,7 @@ namespace Torvolio.PlugIns.PowerPlan
 					equipmentTypes.Remove(userType);
 			}
 			// add all types from the user config 
-			string pathUserGoalMan = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true), "PowerPlan.xml");
+			string pathUserGoalMan = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.User, true), "PowerPlan.xml");
 			if (File.Exists(pathUserGoalMan))
 			{
 				CyConfig configGoalMan = new CyConfig(pathUserGoalMan);
@@ -260,7 +260,7 @@ namespace Torvolio.PlugIns.PowerPlan
 		internal static void SaveEquipmentTypes(List<RoomPowerEquipment> roomsEquipments, RoomPowerEquipment roomEquipment)
 		{
 			// all user data get saved in file 'PowerPlan.xml' in the user AppData folder
-			string path = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.LocalUserAppData, true), "PowerPlan.xml");
+			string path = Path.Combine(GlobalConfig.GetLocalStoragePath(CyConfigStorageType.User, true), "PowerPlan.xml");
 			new XmlDocument();
 			CyConfig config;
 			if (File.Exists(path))
@@ -269,7 +269,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			{
 				// A new user file starts with the "UserType" entry under "Types", so
 				// InitConfigData can find a type to attach the rooms to.
-				config = new CyConfig(Path.GetFileNameWithoutExtension(path), true, CyConfigStorageType.LocalUserAppData);
+				config = new CyConfig(Path.GetFileNameWithoutExtension(path), true, CyConfigStorageType.User);
 				config.Categories["Types", true].Options["UserType", true].Value = Resources.strUser;
 			}
 

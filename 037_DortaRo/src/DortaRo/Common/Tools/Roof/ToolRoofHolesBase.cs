@@ -846,5 +846,6 @@ namespace DortaRo.Common.Tools
     noRubberBand = 2048,
     roofUnderCursor = 4096,
     crossWireBox = 8192,
+    empty = 16384,
   }
 }

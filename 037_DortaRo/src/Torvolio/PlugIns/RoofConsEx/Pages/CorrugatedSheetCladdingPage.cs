@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     // switches off trapezoid and standing seam and sets the roof type.
                     if (corrugatedSheetCladding.Create)
                     {
-                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.CorrugatedSheet;
+                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.CORRUGATEDSHEET;
                         if (trapezCladding != null)
                         {
                             trapezCladding.Create = false;
@@ -136,7 +136,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     {
                         if (standingSeamCladding == null || !standingSeamCladding.Create)
                         {
-                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.Tile;
+                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.NONE;
                         }
                     }
                     // Every crease gets the default crease's values, so per-edge settings are

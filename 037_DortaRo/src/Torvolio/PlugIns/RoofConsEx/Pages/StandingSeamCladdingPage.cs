@@ -122,13 +122,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                         {
                             corrugatedSheetCladding.Create = false;
                         }
-                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.StandingSeam;
+                        roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.STANDINGSEAM;
                     }
                     else if (trapezCladding == null || !trapezCladding.Create)
                     {
                         if (corrugatedSheetCladding == null || !corrugatedSheetCladding.Create)
                         {
-                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.Tile;
+                            roofShapeProperties.CladdingProps.CladdingType = RoofCladdingType.NONE;
                         }
                     }
                     // The values of the default crease overwrite those of every crease on every

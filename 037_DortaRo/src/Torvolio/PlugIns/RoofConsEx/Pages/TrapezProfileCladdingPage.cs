@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     // corrugated and standing seam claddings of the default crease.
                     if (props.Create)
                     {
-                        data.CladdingProps.CladdingType = CyAEC.Elements.Roof.RoofCladdingType.Trapeze;
+                        data.CladdingProps.CladdingType = CyAEC.Elements.Roof.RoofCladdingType.Trapezprofil;
                         if (props2 != null) props2.Create = false;
                         if (props3 != null) props3.Create = false;
                     }

@@ -76,7 +76,7 @@ namespace Torvolio.PlugIns.StartWizard.Tools
             {
                 return;
             }
-            cs.TypeOfCursor = CursorStandard.CursorType.CrossWire;
+            cs.TypeOfCursor = CursorStandard.CursorType.Xyz;
             cs.Lines3DClear();
 
             ISceneNode constructionNode = construction.GetVisualizationObject();

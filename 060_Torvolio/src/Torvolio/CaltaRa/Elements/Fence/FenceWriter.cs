@@ -158,7 +158,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
                     foreach (ITexture texture in textures)
                     {
                         FileEmbeddingType embeddingType = 0;
-                        embeddingType = FileEmbeddingType.External;
+                        embeddingType = FileEmbeddingType.LinkFile;
                         FileChunk chunk4 = CygFile.CreateTextureChunk(texture, embeddingType);
                         if (chunk4 != null)
                         {
@@ -222,7 +222,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
             bool writeToMem = false;
 
             // decide wether to embed mesh in file
-            if (writer.MeshEmbeddingType == FileEmbeddingType.External)
+            if (writer.MeshEmbeddingType == FileEmbeddingType.LinkFile)
             {
                 try
                 {
@@ -233,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements.Fence
                     writeToMem = true;
                 }
             }
-            else if (writer.MeshEmbeddingType == FileEmbeddingType.Embed)
+            else if (writer.MeshEmbeddingType == FileEmbeddingType.EmbedFile)
             {
                 writeToMem = true;
             }

@@ -368,7 +368,7 @@ namespace Torvolio.CaltaRa.Elements.Layer
                     }
 
                     for(int i = 0; i < writtenTextures.Count; i++) {
-                        layoutChunk = CygFile.CreateTextureChunk(writtenTextures[i], FileEmbeddingType.External);
+                        layoutChunk = CygFile.CreateTextureChunk(writtenTextures[i], FileEmbeddingType.Reference);
 
                         if(layoutChunk != null) {
                             layoutFile.Chunks.Add(layoutChunk);

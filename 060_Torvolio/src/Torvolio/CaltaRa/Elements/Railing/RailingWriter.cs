@@ -187,9 +187,9 @@ namespace Torvolio.CaltaRa.Elements.Railing
                     foreach (var tex in texList)
                     {
                         var mode = default(FileEmbeddingType);
-                        // Textures are always written with OnlyIfNotFound; MeshEmbeddingType
+                        // Textures are always written with AllowExternalFile; MeshEmbeddingType
                         // plays no part here.
-                        mode = FileEmbeddingType.OnlyIfNotFound;
+                        mode = FileEmbeddingType.AllowExternalFile;
 
                         var textureChunk = CygFile.CreateTextureChunk(tex, mode);
                         if (textureChunk != null)
@@ -274,7 +274,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
         {
             var needsSaving = false;
 
-            if (writer.MeshEmbeddingType == FileEmbeddingType.OnlyIfNotFound)
+            if (writer.MeshEmbeddingType == FileEmbeddingType.AllowExternalFile)
             {
                 try
                 {
@@ -285,7 +285,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                     needsSaving = true;
                 }
             }
-            else if (writer.MeshEmbeddingType == FileEmbeddingType.Always)
+            else if (writer.MeshEmbeddingType == FileEmbeddingType.ForceInternalFile)
             {
                 needsSaving = true;
             }

@@ -1472,7 +1472,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 		internal bool IsScrewPanel()
 		{
 			RoofCladdingType type = roofElement.RoofProps.CladdingProps.CladdingType;
-			return type == RoofCladdingType.CorrugatedSheet || type == RoofCladdingType.Trapeze;
+			return type == RoofCladdingType.CorrugatedSheet || type == RoofCladdingType.Trapeze || type == RoofCladdingType.CORRUGATEDSHEET || type == RoofCladdingType.Trapezprofil;
 		}
 
 		internal bool CreateMetalParts(NcNode parent)

@@ -12,6 +12,18 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Slat,
         StandingSeam,
         CorrugatedSheet,
-        Trapeze
+        Trapeze,
+        RCT_Trapezprofile,
+        RCT_ProfiledSteelSheet,
+        RCT_StandingSeam,
+        CORRUGATEDSHEET,
+        NONE,
+        STANDINGSEAM,
+        Trapezprofil,
+        None,
+        Trapez,
+        Corrugated,
+        Trapezbinder,
+        Wellblech
     }
 }

@@ -194,7 +194,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
 					// Append texture chunks
 					for (int i = 0; i < textureList.Count; ++i)
 					{
-						chunk = CygFile.CreateTextureChunk(textureList[i], FileEmbeddingType.Embed);
+						chunk = CygFile.CreateTextureChunk(textureList[i], FileEmbeddingType.Embedded);
 						if (chunk != null)
 						{	
 							cygFile.Chunks.Add(chunk);

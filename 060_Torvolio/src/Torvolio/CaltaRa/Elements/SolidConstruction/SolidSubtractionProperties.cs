@@ -240,7 +240,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
         {
             // Get the primitive type of the selected node or of the solid
             // tree root if it is a leaf. Otherwise return an empty string.
-            PrimitiveType primitiveType = PrimitiveType.Complex;
+            PrimitiveType primitiveType = PrimitiveType.TreeArrangement;
             // A root that is a single leaf wins over the selected node; with a composed tree and
             // no selected leaf the type stays TreeArrangement and no section name is returned.
             CsgNodeSolid nodeSolid = selectedNode as CsgNodeSolid;
@@ -254,7 +254,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
                 primitiveType = nodeSolid.PrimitiveType;
             }
 
-            if (primitiveType == PrimitiveType.Complex)
+            if (primitiveType == PrimitiveType.TreeArrangement)
                 return string.Empty;
 
             return GlobalConfig.GetCategoryName(

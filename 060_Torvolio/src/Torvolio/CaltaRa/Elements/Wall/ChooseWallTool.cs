@@ -32,6 +32,9 @@ namespace Torvolio.CaltaRa.Elements.Wall
         {
             Wall,
             WallSide,
+            WALL,
+            AllTypes,
+            Both,
         }
 
 

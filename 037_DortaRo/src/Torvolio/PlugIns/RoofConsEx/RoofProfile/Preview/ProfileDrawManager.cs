@@ -1652,9 +1652,9 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
     {
       switch (secType)
       {
-        case eSectionType.eLeft:
+        case eSectionType.Left:
           return vSectionLeft;
-        case eSectionType.eRight:
+        case eSectionType.Right:
           return vSectionRight;
         default:
           return vSectionLeft;

@@ -487,7 +487,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, "ComputeDivision", ex, LoggingType.ExceptionCaught);
+				Logging.Log(this, "ComputeDivision", ex, LoggingType.Exception);
 			}
 			return false;
 		}
@@ -1248,7 +1248,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, "GetPolygonInDistanceTo", ex, LoggingType.ExceptionCaught);
+				Logging.Log(this, "GetPolygonInDistanceTo", ex, LoggingType.Exception);
 			}
 			return null;
 		}
@@ -2262,7 +2262,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			}
 			catch (Exception ex)
 			{
-				Logging.Log(this, "GetBorderPoly", ex, LoggingType.ExceptionCaught);
+				Logging.Log(this, "GetBorderPoly", ex, LoggingType.Exception);
 			}
 			return null;
 		}
