@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.StairConstruction
       this.numHeadway.MinValue = 2.0;
       this.numHeadway.Name = "numHeadway";
       this.numHeadway.Value = 2.0;
-      this.numHeadway.ValueType = NumericValueType.Common;
+      this.numHeadway.ValueType = NumericValueType.Double;
       componentResourceManager.ApplyResources(this.lblHeadway, "lblHeadway");
       this.lblHeadway.Name = "lblHeadway";
       this.Controls.Add((Control) this.gBoxStairAperture);

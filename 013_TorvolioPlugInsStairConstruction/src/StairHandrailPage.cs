@@ -606,7 +606,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numComfortableStepRise.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numComfortableStepRise, "numericEditor2");
 			this.numComfortableStepRise.Name = "numericEditor2";
-			this.numComfortableStepRise.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numComfortableStepRise.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// label3
 			// 
@@ -618,14 +618,14 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numComfortableStepTread.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numComfortableStepTread, "numericEditor3");
 			this.numComfortableStepTread.Name = "numericEditor3";
-			this.numComfortableStepTread.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numComfortableStepTread.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// numStepsMaxHeight
 			// 
 			this.numStepsMaxHeight.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numStepsMaxHeight, "numericEditor1");
 			this.numStepsMaxHeight.Name = "numericEditor1";
-			this.numStepsMaxHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numStepsMaxHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// label1
 			// 
@@ -656,7 +656,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			resources.ApplyResources(this.numDisplacement, "numDisplacement");
 			this.numDisplacement.MaxValue = 99D;
 			this.numDisplacement.Name = "numDisplacement";
-			this.numDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// rdoHandrail
 			// 
@@ -677,7 +677,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numFoodrailHeight.MinValue = 0.05D;
 			this.numFoodrailHeight.Name = "numFoodrailHeight";
 			this.numFoodrailHeight.Value = 0.5D;
-			this.numFoodrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numFoodrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblHandrailHeight
 			// 
@@ -692,7 +692,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numHandrailHeight.MaxValue = 1.5D;
 			this.numHandrailHeight.MinValue = 0.8D;
 			this.numHandrailHeight.Name = "numHandrailHeight";
-			this.numHandrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHandrailHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// cboFoodrailform
 			// 
@@ -735,7 +735,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numFoodrailWidth.MinValue = 0.01D;
 			this.numFoodrailWidth.Name = "numFoodrailWidth";
 			this.numFoodrailWidth.Value = 0.25D;
-			this.numFoodrailWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numFoodrailWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblFoodrailThickness
 			// 
@@ -761,7 +761,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numFoodrailThickness.MinValue = 0.01D;
 			this.numFoodrailThickness.Name = "numFoodrailThickness";
 			this.numFoodrailThickness.Value = 0.25D;
-			this.numFoodrailThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numFoodrailThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblFoodRail
 			// 
@@ -818,7 +818,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numHandrailformWidth.MinValue = 0.01D;
 			this.numHandrailformWidth.Name = "numHandrailformWidth";
 			this.numHandrailformWidth.Value = 0.25D;
-			this.numHandrailformWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHandrailformWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblHandrailWidth
 			// 
@@ -834,7 +834,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numHandrailformThickness.MinValue = 0.01D;
 			this.numHandrailformThickness.Name = "numHandrailformThickness";
 			this.numHandrailformThickness.Value = 0.25D;
-			this.numHandrailformThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHandrailformThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// cboStaves
 			// 
@@ -885,7 +885,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numStavesThickness.MinValue = 0.01D;
 			this.numStavesThickness.Name = "numStavesThickness";
 			this.numStavesThickness.Value = 0.25D;
-			this.numStavesThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numStavesThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblStaveDisplacement
 			// 
@@ -901,7 +901,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numStavesWidth.MinValue = 0.01D;
 			this.numStavesWidth.Name = "numStavesWidth";
 			this.numStavesWidth.Value = 0.25D;
-			this.numStavesWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numStavesWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// numStavesDisplacement
 			// 
@@ -911,7 +911,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numStavesDisplacement.MaxValue = 99D;
 			this.numStavesDisplacement.MinValue = -99D;
 			this.numStavesDisplacement.Name = "numStavesDisplacement";
-			this.numStavesDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numStavesDisplacement.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblStavesWidth
 			// 
@@ -930,7 +930,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			resources.ApplyResources(this.numStavesDistance, "numStavesDistance");
 			this.numStavesDistance.MaxValue = 99D;
 			this.numStavesDistance.Name = "numStavesDistance";
-			this.numStavesDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numStavesDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblStavesDistance
 			// 
@@ -982,7 +982,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numNewelThickness.MinValue = 0.01D;
 			this.numNewelThickness.Name = "numNewelThickness";
 			this.numNewelThickness.Value = 0.25D;
-			this.numNewelThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numNewelThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// numNewelWidth
 			// 
@@ -993,7 +993,7 @@ namespace Torvolio.PlugIns.StairConstruction
 			this.numNewelWidth.MinValue = 0.01D;
 			this.numNewelWidth.Name = "numNewelWidth";
 			this.numNewelWidth.Value = 0.25D;
-			this.numNewelWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numNewelWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DialogDistance;
 			// 
 			// lblNewelThickness
 			// 

@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numMinLength.MaxValue = 99D;
             this.numMinLength.Name = "numMinLength";
             this.numMinLength.Value = 1D;
-            this.numMinLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numMinLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Meter;
             // 
             // label1
             // 

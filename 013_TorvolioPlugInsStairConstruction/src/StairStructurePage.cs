@@ -439,14 +439,14 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numStringboardThickness.MinValue = 1E-3;
             this.numStringboardThickness.Name = "numStringboardThickness";
             this.numStringboardThickness.Value = 1.0;
-            this.numStringboardThickness.ValueType = NumericValueType.Common;
+            this.numStringboardThickness.ValueType = NumericValueType.Real;
             this.numStepShoulder.BackColor = Color.Transparent;
             this.numStepShoulder.DecimalPlaces = -4;
             resources.ApplyResources(this.numStepShoulder, "numStepShoulder");
             this.numStepShoulder.MaxValue = 0.10;
             this.numStepShoulder.Name = "numStepShoulder";
             this.numStepShoulder.Value = 0.10;
-            this.numStepShoulder.ValueType = NumericValueType.Common;
+            this.numStepShoulder.ValueType = NumericValueType.Real;
             // Only the step shoulder editor is wired to a change handler here.
             this.numStepShoulder.ValueChanged += new EventHandler(this.numStepShoulder_ValueChanged);
             this.numDistanceStepToStringboard.BackColor = Color.Transparent;
@@ -455,7 +455,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numDistanceStepToStringboard.MaxValue = 10.0;
             this.numDistanceStepToStringboard.Name = "numDistanceStepToStringboard";
             this.numDistanceStepToStringboard.Value = 1.0;
-            this.numDistanceStepToStringboard.ValueType = NumericValueType.Common;
+            this.numDistanceStepToStringboard.ValueType = NumericValueType.Real;
             resources.ApplyResources(this.lblDistanceStepToStringboard, "lblDistanceStepToStringboard");
             this.lblDistanceStepToStringboard.Name = "lblDistanceStepToStringboard";
             resources.ApplyResources(this.lblStringboardThickness, "lblStringboardThickness");
@@ -469,7 +469,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numFlightpanelThicknessNStringboardWidth.MinValue = 0.1;
             this.numFlightpanelThicknessNStringboardWidth.Name = "numFlightpanelThicknessNStringboardWidth";
             this.numFlightpanelThicknessNStringboardWidth.Value = 0.5;
-            this.numFlightpanelThicknessNStringboardWidth.ValueType = NumericValueType.Common;
+            this.numFlightpanelThicknessNStringboardWidth.ValueType = NumericValueType.Real;
             this.numThicknessStepNCovering.BackColor = Color.Transparent;
             this.numThicknessStepNCovering.DecimalPlaces = -4;
             resources.ApplyResources(this.numThicknessStepNCovering, "numThicknessStepNCovering");
@@ -477,7 +477,7 @@ namespace Torvolio.PlugIns.StairConstruction
             this.numThicknessStepNCovering.MinValue = 1E-3;
             this.numThicknessStepNCovering.Name = "numThicknessStepNCovering";
             this.numThicknessStepNCovering.Value = 0.25;
-            this.numThicknessStepNCovering.ValueType = NumericValueType.Common;
+            this.numThicknessStepNCovering.ValueType = NumericValueType.Real;
             resources.ApplyResources(this.lblFlightpanelThicknessNStringboardWidth, "lblFlightpanelThicknessNStringboardWidth");
             this.lblFlightpanelThicknessNStringboardWidth.Name = "lblFlightpanelThicknessNStringboardWidth";
             resources.ApplyResources(this.lblThicknessStepNCovering, "lblThicknessStepNCovering");

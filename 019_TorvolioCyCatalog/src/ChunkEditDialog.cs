@@ -640,7 +640,7 @@ namespace Torvolio.CyCatalog
 	        this.m_numDepth.LabelWidth = 24;
 	        resources.ApplyResources(this.m_numDepth, "numDepth");
 	        this.m_numDepth.Name = "numDepth";
-	        this.m_numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+	        this.m_numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Float;
 	        // 
 	        // m_numHeight
 	        // 
@@ -649,7 +649,7 @@ namespace Torvolio.CyCatalog
 	        this.m_numHeight.LabelWidth = 24;
 	        resources.ApplyResources(this.m_numHeight, "numHeight");
 	        this.m_numHeight.Name = "numHeight";
-	        this.m_numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+	        this.m_numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Float;
 	        // 
 	        // m_numWidth
 	        // 
@@ -658,7 +658,7 @@ namespace Torvolio.CyCatalog
 	        this.m_numWidth.LabelWidth = 24;
 	        resources.ApplyResources(this.m_numWidth, "numWidth");
 	        this.m_numWidth.Name = "numWidth";
-	        this.m_numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+	        this.m_numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Float;
 	        // 
 	        // m_lblPathValue
 	        // 

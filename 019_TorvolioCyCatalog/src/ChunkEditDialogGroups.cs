@@ -566,7 +566,7 @@ namespace Torvolio.CyCatalog
 			this.numDepth.LabelWidth = 24;
 			resources.ApplyResources(this.numDepth, "numDepth");
 			this.numDepth.Name = "numDepth";
-			this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// numHeight
 			// 
@@ -575,7 +575,7 @@ namespace Torvolio.CyCatalog
 			this.numHeight.LabelWidth = 24;
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// numWidth
 			// 
@@ -584,7 +584,7 @@ namespace Torvolio.CyCatalog
 			this.numWidth.LabelWidth = 24;
 			resources.ApplyResources(this.numWidth, "numWidth");
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblPathValue
 			// 

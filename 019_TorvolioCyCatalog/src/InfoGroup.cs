@@ -642,7 +642,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             this.numDefaultZ.MaxValue = 1000D;
             this.numDefaultZ.MinValue = -1000D;
             this.numDefaultZ.Name = "numDefaultZ";
-            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
             // 
             // numDepth
             // 
@@ -651,7 +651,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             this.numDepth.LabelWidth = 24;
             resources.ApplyResources(this.numDepth, "numDepth");
             this.numDepth.Name = "numDepth";
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
             // 
             // numHeight
             // 
@@ -660,7 +660,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             this.numHeight.LabelWidth = 24;
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
             // 
             // numWidth
             // 
@@ -669,7 +669,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             this.numWidth.LabelWidth = 24;
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length1;
             // 
             // lblPathValue
             // 

@@ -715,7 +715,7 @@ namespace Torvolio.CyCatalog
             this.numDepth.Editable = false;
             this.numDepth.LabelWidth = 24;
             this.numDepth.Name = "numDepth";
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
             // 
             // numHeight
             // 
@@ -724,7 +724,7 @@ namespace Torvolio.CyCatalog
             this.numHeight.Editable = false;
             this.numHeight.LabelWidth = 24;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
             // 
             // numWidth
             // 
@@ -733,7 +733,7 @@ namespace Torvolio.CyCatalog
             this.numWidth.Editable = false;
             this.numWidth.LabelWidth = 24;
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
             // 
             // lblPathValue
             // 
@@ -885,7 +885,7 @@ namespace Torvolio.CyCatalog
             this.numDefaultZ.MaxValue = 1000D;
             this.numDefaultZ.MinValue = -1000D;
             this.numDefaultZ.Name = "numDefaultZ";
-            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDefaultZ.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal2Places;
             // 
             // lblDefaultZ
             // 

@@ -410,7 +410,7 @@ namespace Torvolio.CyCatalog
             this.numHeight.LabelWidth = 24;
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // numWidth
             // 
@@ -419,7 +419,7 @@ namespace Torvolio.CyCatalog
             this.numWidth.LabelWidth = 24;
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblPathValue
             // 

@@ -99,7 +99,7 @@ namespace Torvolio.CyCatalog
             this.numHeight.MinValue = 0.0001D;
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Size;
             //
             // numWidth
             //
@@ -108,7 +108,7 @@ namespace Torvolio.CyCatalog
             this.numWidth.MinValue = 0.0001D;
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Size;
             //
             // lblHeight
             //

@@ -1011,7 +1011,7 @@ namespace Torvolio.PlugIns.SolarPlants
             EditValueDialog dlg = new EditValueDialog(res);
             dlg.Description = Strings.strDistanceDescription;
             dlg.Title = Strings.strDistanceTitle;
-            dlg.ValueType = NumericValueType.Length;
+            dlg.ValueType = NumericValueType.Distance;
             if (dlg.ShowDialog(Application.MDIWindow) == DialogResult.OK)
             {
                 res = dlg.CurrentValue;

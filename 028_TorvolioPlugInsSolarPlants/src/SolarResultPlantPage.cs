@@ -457,7 +457,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			this.numSystemLosses.Editable = false;
 			resources.ApplyResources(this.numSystemLosses, "numSystemLosses");
 			((Control)this.numSystemLosses).Name = "numSystemLosses";
-			this.numSystemLosses.ValueType = NumericValueType.Percentage;
+			this.numSystemLosses.ValueType = NumericValueType.Percent;
 			//
 			// numEffectivity
 			//
@@ -465,7 +465,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			this.numEffectivity.Editable = false;
 			resources.ApplyResources(this.numEffectivity, "numEffectivity");
 			((Control)this.numEffectivity).Name = "numEffectivity";
-			this.numEffectivity.ValueType = NumericValueType.Percentage;
+			this.numEffectivity.ValueType = NumericValueType.Percent;
 			//
 			// numAzimuth
 			//

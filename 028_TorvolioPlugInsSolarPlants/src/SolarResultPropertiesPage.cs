@@ -417,7 +417,7 @@ namespace Torvolio.PlugIns.SolarPlants
 			numOwnConsumptionPercentage.MaxValue = 1.0;
 			numOwnConsumptionPercentage.Name = "numOwnConsumptionPercentage";
 			numOwnConsumptionPercentage.Value = 0.3;
-			numOwnConsumptionPercentage.ValueType = NumericValueType.Common;
+			numOwnConsumptionPercentage.ValueType = NumericValueType.Real;
 			grpWidget.Controls.Add(chkShowSolarWidget);
 			componentResourceManager.ApplyResources(grpWidget, "grpWidget");
 			grpWidget.Name = "grpWidget";

@@ -241,7 +241,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numBaseHeight.MaxValue = 10D;
 			this.numBaseHeight.MinValue = -10D;
 			this.numBaseHeight.Name = "numBaseHeight";
-			this.numBaseHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numBaseHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
 			// 
 			// lblBaseHeight
 			// 

@@ -483,7 +483,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numBoardWidth.MinValue = 0.001;
             this.numBoardWidth.Name = "numBoardWidth";
             this.numBoardWidth.Value = 0.02;
-            this.numBoardWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numBoardWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.length;
             // 
             // numSectionAngle
             // 
@@ -493,7 +493,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numSectionAngle.MaxValue = 6.2831;
             this.numSectionAngle.Name = "numSectionAngle";
             this.numSectionAngle.Value = 0.7853500001100001;
-            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
+            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.angle;
             // 
             // optAngle
             // 
@@ -515,7 +515,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numHeight.MinValue = 0.05;
             this.numHeight.Name = "numHeight";
             this.numHeight.Value = 0.19;
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.length;
             // 
             // EavesDetails
             // 

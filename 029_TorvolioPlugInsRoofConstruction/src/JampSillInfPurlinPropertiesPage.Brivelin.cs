@@ -238,7 +238,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numWidth.MinValue = ((double)(-1000));
 			this.numWidth.Name = "numWidth";
 			this.numWidth.Value = 0.15;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
             this.numWidth.ValueChanged += new System.EventHandler(this.OnNumWidth_ValueChanged);
 			// 
 			// numSupportHeight
@@ -250,7 +250,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numSupportHeight.MinValue = ((double)(-1000));
 			this.numSupportHeight.Name = "numSupportHeight";
 			this.numSupportHeight.Value = 0.15;
-            this.numSupportHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numSupportHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
             this.numSupportHeight.ValueChanged += new System.EventHandler(this.OnNumSupportHeight_ValueChanged);
 			this.numSupportHeight.Leave += new System.EventHandler(this.OnNumSupportHeight_Leave);
 			// 
@@ -278,7 +278,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numThickness.MinValue = ((double)(-1000));
 			this.numThickness.Name = "numThickness";
 			this.numThickness.Value = 0.15;
-            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
             this.numThickness.ValueChanged += new System.EventHandler(this.OnNumThickness_ValueChanged);
 			// 
 			// lblRightAngledWood
@@ -295,7 +295,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numRightAngledWood.MinValue = ((double)(-1000));
 			this.numRightAngledWood.Name = "numRightAngledWood";
 			this.numRightAngledWood.Value = 0.15;
-            this.numRightAngledWood.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numRightAngledWood.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
             this.numRightAngledWood.ValueChanged += new System.EventHandler(this.OnNumRightAngledWood_ValueChanged);
 			// 
 			// lblDistance
@@ -312,7 +312,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			this.numDistance.MinValue = ((double)(-1000));
 			this.numDistance.Name = "numDistance";
 			this.numDistance.Value = 0.15;
-            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyDistance;
             this.numDistance.ValueChanged += new System.EventHandler(this.OnNumDistance_ValueChanged);
 			// 
 			// grpVariableValue

@@ -308,7 +308,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numAngle.MinValue = -360D;
             this.numAngle.Name = "numAngle";
             this.numAngle.Value = 0.78535000011000014D;
-            this.numAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
+            this.numAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.vt_Angle;
             // 
             // optAngle
             // 
@@ -366,7 +366,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numSectionLength.MinValue = -1D;
             this.numSectionLength.Name = "numSectionLength";
             this.numSectionLength.Value = 1D;
-            this.numSectionLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numSectionLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.vt_Distance;
             // 
             // label1
             // 
@@ -382,7 +382,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numSectionAngle.MinValue = -360D;
             this.numSectionAngle.Name = "numSectionAngle";
             this.numSectionAngle.Value = 0.78535000011000014D;
-            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
+            this.numSectionAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.vt_Angle;
             // 
             // optSectionAngle
             // 

@@ -193,7 +193,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numPitch.Name = "numPitch";
             this.numPitch.RoundValue = false;
             this.numPitch.Value = 1;
-            this.numPitch.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
+            this.numPitch.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Pitch;
             // 
             // lblHeight
             // 

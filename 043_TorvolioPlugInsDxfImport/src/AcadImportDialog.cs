@@ -333,7 +333,7 @@ public class AcadImportDialog : CyDialog
         numHeight.MaxValue = 2000000000.0;
         numHeight.Name = "numHeight";
         numHeight.Value = 1.0;
-        numHeight.ValueType = NumericValueType.Length;
+        numHeight.ValueType = NumericValueType.Size;
         numWidth.BackColor = System.Drawing.Color.Transparent;
         numWidth.Editable = false;
         numWidth.LabelWidth = 24;
@@ -341,7 +341,7 @@ public class AcadImportDialog : CyDialog
         numWidth.MaxValue = 2000000000.0;
         numWidth.Name = "numWidth";
         numWidth.Value = 1.0;
-        numWidth.ValueType = NumericValueType.Length;
+        numWidth.ValueType = NumericValueType.Size;
         resources.ApplyResources(lblHeight, "lblHeight");
         lblHeight.Name = "lblHeight";
         resources.ApplyResources(lblWidth, "lblWidth");

@@ -429,7 +429,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 			this.numHeight.MaxValue = 10000;
 			this.numHeight.MinValue = 0.001;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			this.numHeight.ValueChanging += new System.EventHandler( this.numHeight_ValueChanged );
 			this.numHeight.ValueChanged += new System.EventHandler( this.numHeight_ValueChanged );
 			// 
@@ -440,7 +440,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 			this.numWidth.MaxValue = 10000;
 			this.numWidth.MinValue = 0.001;
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			this.numWidth.ValueChanged += new System.EventHandler( this.numWidth_ValueChanged );
 			// 
 			// lblWidth

@@ -166,7 +166,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			this.numHeight.MaxValue = 10000D;
 			this.numHeight.MinValue = 0.001D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
 			// 
 			// numWidth
 			// 
@@ -175,7 +175,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			this.numWidth.MaxValue = 10000D;
 			this.numWidth.MinValue = 0.001D;
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
 			// 
 			// lblWidth
 			// 

@@ -480,7 +480,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numLength.BackColor = System.Drawing.Color.Transparent;
 		resources.ApplyResources(numLength, "numLength");
 		numLength.Name = "numLength";
-		numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+		numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
 		resources.ApplyResources(lblLength, "lblLength");
 		lblLength.Name = "lblLength";
 		grpLineProps.Controls.Add(lblLineNameValue);
@@ -561,13 +561,13 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numSymbolHeight.MaxValue = 10000.0;
 		numSymbolHeight.MinValue = 0.001;
 		numSymbolHeight.Name = "numSymbolHeight";
-		numSymbolHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+		numSymbolHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
 		numSymbolWidth.BackColor = System.Drawing.Color.Transparent;
 		resources.ApplyResources(numSymbolWidth, "numSymbolWidth");
 		numSymbolWidth.MaxValue = 10000.0;
 		numSymbolWidth.MinValue = 0.001;
 		numSymbolWidth.Name = "numSymbolWidth";
-		numSymbolWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+		numSymbolWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
 		resources.ApplyResources(label2, "label2");
 		label2.Name = "label2";
 		view2DControl.AllowZoom = false;
@@ -622,7 +622,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numArrowWidth.MaxValue = 10000.0;
 		numArrowWidth.MinValue = 0.001;
 		numArrowWidth.Name = "numArrowWidth";
-		numArrowWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+		numArrowWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
 		numArrowWidth.ValueChanged += new System.EventHandler(ArrowControl_ValueChanged);
 		resources.ApplyResources(chkArrowAtStart, "chkArrowAtStart");
 		chkArrowAtStart.Name = "chkArrowAtStart";
@@ -633,7 +633,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 		numArrowHeight.MaxValue = 10000.0;
 		numArrowHeight.MinValue = 0.001;
 		numArrowHeight.Name = "numArrowHeight";
-		numArrowHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+		numArrowHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpaceUnit;
 		numArrowHeight.ValueChanged += new System.EventHandler(ArrowControl_ValueChanged);
 		resources.ApplyResources(lblArrowHeight, "lblArrowHeight");
 		lblArrowHeight.Name = "lblArrowHeight";

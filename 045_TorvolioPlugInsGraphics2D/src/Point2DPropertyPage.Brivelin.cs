@@ -76,7 +76,7 @@ namespace Torvolio.PlugIns.Graphics2D
       this.numDiameter.MaxValue = 10000;
       this.numDiameter.MinValue = 0.001;
       this.numDiameter.Name = "numDiameter";
-      this.numDiameter.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+      this.numDiameter.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveDouble;
       // 
       // lblDiameter
       // 

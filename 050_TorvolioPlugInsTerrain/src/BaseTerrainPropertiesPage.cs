@@ -400,7 +400,7 @@ namespace Torvolio.Plugins.Terrain
             this.numNN.MinValue = -100D;
             this.numNN.Name = "numNN";
             this.numNN.Value = 0D;
-            this.numNN.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numNN.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // lblNN
             // 
@@ -428,7 +428,7 @@ namespace Torvolio.Plugins.Terrain
             this.numY.MaxValue = 1000D;
             this.numY.MinValue = -1000D;
             this.numY.Name = "numY";
-            this.numY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // numX
             // 
@@ -437,7 +437,7 @@ namespace Torvolio.Plugins.Terrain
             this.numX.MaxValue = 1000D;
             this.numX.MinValue = -1000D;
             this.numX.Name = "numX";
-            this.numX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // numHeight
             // 
@@ -445,7 +445,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MinValue = 0.01D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // numDepth
             // 
@@ -455,7 +455,7 @@ namespace Torvolio.Plugins.Terrain
             this.numDepth.MinValue = 1D;
             this.numDepth.Name = "numDepth";
             this.numDepth.Value = 100D;
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // numWidth
             // 
@@ -465,7 +465,7 @@ namespace Torvolio.Plugins.Terrain
             this.numWidth.MinValue = 1D;
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 100D;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
             // 
             // lblY
             // 

@@ -268,7 +268,7 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.MaxValue = 500000000D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// label1
 			// 
@@ -281,7 +281,7 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.numHeightBelowGround, "numHeightBelowGround");
 			this.numHeightBelowGround.MaxValue = 500000000D;
 			this.numHeightBelowGround.Name = "numHeightBelowGround";
-			this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// label2
 			// 

@@ -333,7 +333,7 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.numHeightBelowGround, "numHeightBelowGround");
 			this.numHeightBelowGround.MaxValue = 500000000000D;
 			this.numHeightBelowGround.Name = "numHeightBelowGround";
-			this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// label1
 			// 
@@ -346,7 +346,7 @@ namespace Torvolio.Plugins.Terrain
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.MaxValue = 500000000000D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// lblWidth
 			// 
@@ -360,7 +360,7 @@ namespace Torvolio.Plugins.Terrain
 			this.numWidth.MaxValue = 500000D;
 			this.numWidth.MinValue = 0.1D;
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// TerrainElementPathPropertiesPage
 			// 

@@ -182,7 +182,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numArea, "numArea");
             this.numArea.MaxValue = 500000000D;
             this.numArea.Name = "numArea";
-            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Area;
+            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DistanceSquared;
             // 
             // label2
             // 
@@ -195,7 +195,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numHeightBelowGround, "numHeightBelowGround");
             this.numHeightBelowGround.MaxValue = 500000000D;
             this.numHeightBelowGround.Name = "numHeightBelowGround";
-            this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeightBelowGround.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // label1
             // 
@@ -208,7 +208,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MaxValue = 500000000D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblWidth
             // 
@@ -222,7 +222,7 @@ namespace Torvolio.Plugins.Terrain
             this.numWidth.MaxValue = 5000000D;
             this.numWidth.MinValue = 0.1D;
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // TerrainElementRiverPropertiesPage
             // 

@@ -274,7 +274,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numVolume, "numVolume");
             this.numVolume.MaxValue = 5E+09;
             this.numVolume.Name = "numVolume";
-            this.numVolume.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Volume;
+            this.numVolume.ValueType = Torvolio.CyGUI.Controls.NumericValueType.VolumeUnits;
             // 
             // lblArea
             // 
@@ -287,7 +287,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numArea, "numArea");
             this.numArea.MaxValue = 5E+09;
             this.numArea.Name = "numArea";
-            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Area;
+            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.AreaUnits;
             // 
             // label2
             // 

@@ -222,7 +222,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MinValue = -100D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lstCoordinates
             // 

@@ -163,7 +163,7 @@ namespace Torvolio.Plugins.Terrain
             this.numX.MaxValue = 1000D;
             this.numX.MinValue = -1000D;
             this.numX.Name = "numX";
-            this.numX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblX
             // 
@@ -176,7 +176,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numY, "numY");
             this.numY.MinValue = -100D;
             this.numY.Name = "numY";
-            this.numY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblY
             // 
@@ -189,7 +189,7 @@ namespace Torvolio.Plugins.Terrain
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MinValue = -100D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblHeight
             // 

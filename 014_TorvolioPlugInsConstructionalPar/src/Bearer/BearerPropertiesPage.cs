@@ -307,7 +307,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       this.edtHeight.MinValue = 0.01;
       this.edtHeight.Name = "edtHeight";
       this.edtHeight.Value = 1.0;
-      this.edtHeight.ValueType = NumericValueType.Common;
+      this.edtHeight.ValueType = NumericValueType.Double;
       componentResourceManager.ApplyResources(this.lblHeight, "lblHeight");
       this.lblHeight.Name = "lblHeight";
       this.edtWidth.BackColor = Color.Transparent;
@@ -316,13 +316,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       this.edtWidth.MinValue = 0.01;
       this.edtWidth.Name = "edtWidth";
       this.edtWidth.Value = 1.0;
-      this.edtWidth.ValueType = NumericValueType.Common;
+      this.edtWidth.ValueType = NumericValueType.Double;
       this.edtLength.BackColor = Color.Transparent;
       componentResourceManager.ApplyResources(this.edtLength, "edtLength");
       this.edtLength.MinValue = 0.01;
       this.edtLength.Name = "edtLength";
       this.edtLength.Value = 1.0;
-      this.edtLength.ValueType = NumericValueType.Common;
+      this.edtLength.ValueType = NumericValueType.Double;
       componentResourceManager.ApplyResources(this.lblWidth, "lblWidth");
       this.lblWidth.Name = "lblWidth";
       componentResourceManager.ApplyResources(this.lblLength, "lblLength");

@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numLevel.MinValue = -10000D;
             this.numLevel.Name = "numLevel";
             this.numLevel.Value = 0D;
-            this.numLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             this.numLevel.ValueChanged += new System.EventHandler(this.CopyStorySettingsPage_OnDialogPageChanged);
             // 
             // lblLevel
@@ -359,7 +359,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numNewLevel.MinValue = -10000D;
             this.numNewLevel.Name = "numNewLevel";
             this.numNewLevel.Value = 0D;
-            this.numNewLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numNewLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // label3
             // 

@@ -266,7 +266,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numDX.MinValue = -100D;
             this.numDX.Name = "numDX";
             this.numDX.Value = 1;
-            this.numDX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.LengthValue;
             this.numDX.ValueChanging += new System.EventHandler(this.numDX_ValueChanging);
             this.numDX.ValueChanged += new System.EventHandler(this.numDX_ValueChanged);
             // 
@@ -283,7 +283,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             this.numDY.MinValue = -100D;
             this.numDY.Name = "numDY";
             this.numDY.Value = 1;
-            this.numDY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.LengthValue;
             this.numDY.ValueChanging += new System.EventHandler(this.numDY_ValueChanging);
             this.numDY.ValueChanged += new System.EventHandler(this.numDY_ValueChanged);
             // 

@@ -545,7 +545,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             this.edtHeightAboveRidge.MaxValue = 10D;
             this.edtHeightAboveRidge.Name = "edtHeightAboveRidge";
             this.edtHeightAboveRidge.Value = 1D;
-            this.edtHeightAboveRidge.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtHeightAboveRidge.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
             // 
             // edtDepth
             // 
@@ -553,7 +553,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             resources.ApplyResources(this.edtDepth, "edtDepth");
             this.edtDepth.Name = "edtDepth";
             this.edtDepth.Value = 1D;
-            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
             // 
             // edtWidth
             // 
@@ -561,7 +561,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             resources.ApplyResources(this.edtWidth, "edtWidth");
             this.edtWidth.Name = "edtWidth";
             this.edtWidth.Value = 1D;
-            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
             // 
             // label5
             // 
@@ -580,7 +580,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             this.edtHeightFixed.MinValue = 0.01D;
             this.edtHeightFixed.Name = "edtHeightFixed";
             this.edtHeightFixed.Value = 1D;
-            this.edtHeightFixed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtHeightFixed.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
             // 
             // optHeightFixed
             // 
@@ -698,7 +698,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
             this.edtFlueDimension.MinValue = 0.01D;
             this.edtFlueDimension.Name = "edtFlueDimension";
             this.edtFlueDimension.Value = 1D;
-            this.edtFlueDimension.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtFlueDimension.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Metric;
             // 
             // lblDiameter
             // 

@@ -315,7 +315,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 			this.edtHeight.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.edtHeight, "edtHeight");
 			this.edtHeight.Name = "edtHeight";
-			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Positive;
 			// 
 			// edtLevel
 			// 
@@ -323,7 +323,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 			this.edtLevel.Editable = false;
 			resources.ApplyResources(this.edtLevel, "edtLevel");
 			this.edtLevel.Name = "edtLevel";
-			this.edtLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.edtLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Positive;
 			// 
 			// lblHeight
 			// 

@@ -97,7 +97,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtThickness.MaxValue = 10.0;
       this.edtThickness.MinValue = 0.001;
       this.edtThickness.Name = "edtThickness";
-      this.edtThickness.ValueType = NumericValueType.Common;
+      this.edtThickness.ValueType = NumericValueType.PositiveValue;
       resourceManager.ApplyResources((object) this.lblThickness, "lblThichness");
       this.lblThickness.Name = "lblThichness";
       this.edtLevel.BackColor = Color.Transparent;
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtLevel.MaxValue = 1000.0;
       this.edtLevel.MinValue = -1000.0;
       this.edtLevel.Name = "edtLevel";
-      this.edtLevel.ValueType = NumericValueType.Common;
+      this.edtLevel.ValueType = NumericValueType.PositiveValue;
       resourceManager.ApplyResources((object) this.lblLevel, "lblLevel");
       this.lblLevel.Name = "lblLevel";
       this.grpRepresentation.Controls.Add((Control) this.lblMaterial);

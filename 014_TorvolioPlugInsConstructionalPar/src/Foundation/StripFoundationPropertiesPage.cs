@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtThickness.MaxValue = 10.0;
       this.edtThickness.MinValue = 0.001;
       this.edtThickness.Name = "edtThickness";
-      this.edtThickness.ValueType = NumericValueType.Common;
+      this.edtThickness.ValueType = NumericValueType.PositiveValue;
       resourceManager.ApplyResources((object) this.lblThickness, "lblThichness");
       this.lblThickness.Name = "lblThichness";
       resourceManager.ApplyResources((object) this.edtHeight, "edtHeight");
@@ -109,13 +109,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       this.edtHeight.MaxValue = 10.0;
       this.edtHeight.MinValue = 0.001;
       this.edtHeight.Name = "edtHeight";
-      this.edtHeight.ValueType = NumericValueType.Common;
+      this.edtHeight.ValueType = NumericValueType.PositiveValue;
       resourceManager.ApplyResources((object) this.edtLevel, "edtLevel");
       this.edtLevel.BackColor = Color.Transparent;
       this.edtLevel.MaxValue = 1000.0;
       this.edtLevel.MinValue = -1000.0;
       this.edtLevel.Name = "edtLevel";
-      this.edtLevel.ValueType = NumericValueType.Common;
+      this.edtLevel.ValueType = NumericValueType.PositiveValue;
       resourceManager.ApplyResources((object) this.lblHeight, "lblHeight");
       this.lblHeight.Name = "lblHeight";
       resourceManager.ApplyResources((object) this.lblLevel, "lblLevel");

@@ -474,7 +474,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             resources.ApplyResources(edtParapetHeight, "edtParapetHeight");
             edtParapetHeight.Name = "edtParapetHeight";
             edtParapetHeight.Value = (double)1;
-            edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // edtHeight
             // 
@@ -484,7 +484,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             edtHeight.MinValue = (double)0.01;
             edtHeight.Name = "edtHeight";
             edtHeight.Value = (double)1;
-            edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // edtWidth
             // 
@@ -494,7 +494,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             edtWidth.MinValue = (double)0.01;
             edtWidth.Name = "edtWidth";
             edtWidth.Value = (double)1;
-            edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             resources.ApplyResources(lblParapetHeight, "lblParapetHeight");
             lblParapetHeight.Name = "lblParapetHeight";
             resources.ApplyResources(lblHeight, "lblHeight");
@@ -528,7 +528,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numElementHeight.MinValue = (double)0.01;
             numElementHeight.Name = "numElementHeight";
             numElementHeight.Value = (double)1;
-            numElementHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            numElementHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // numElementWidth
             // 
@@ -538,7 +538,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numElementWidth.MinValue = (double)0.01;
             numElementWidth.Name = "numElementWidth";
             numElementWidth.Value = (double)1;
-            numElementWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            numElementWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // lblElementHeight
             // 
@@ -580,7 +580,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numDoorRebate.MinValue = -1.0;
             numDoorRebate.Name = "numDoorRebate";
             numDoorRebate.Value = 1.0;
-            numDoorRebate.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            numDoorRebate.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // lblDoorOverlap
             // 
@@ -595,7 +595,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numDoorOverlap.MaxValue = 1.0;
             numDoorOverlap.Name = "numDoorOverlap";
             numDoorOverlap.Value = 1.0;
-            numDoorOverlap.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            numDoorOverlap.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // catalogFileSelector
             // 
@@ -675,7 +675,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numRevealDepth.MinValue = 0.001;
             numRevealDepth.Name = "numRevealDepth";
             numRevealDepth.Value = 1.0;
-            numRevealDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            numRevealDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // numFrameDepth
             // 
@@ -686,7 +686,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numFrameDepth.MinValue = 0.001;
             numFrameDepth.Name = "numFrameDepth";
             numFrameDepth.Value = 1.0;
-            numFrameDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            numFrameDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // numFrameWidth
             // 
@@ -697,7 +697,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             numFrameWidth.MinValue = 0.001;
             numFrameWidth.Name = "numFrameWidth";
             numFrameWidth.Value = 1.0;
-            numFrameWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            numFrameWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ModelDistance;
             // 
             // lblRevealDepth
             // 

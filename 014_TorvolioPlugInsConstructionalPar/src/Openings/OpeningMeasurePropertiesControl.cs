@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.numeditLineLength.MinValue = -6.2831853071795862;
 			this.numeditLineLength.Name = "numlineLength";
 			this.numeditLineLength.RoundValue = false;
-			this.numeditLineLength.ValueType = CyGUI.Controls.NumericValueType.Length;
+			this.numeditLineLength.ValueType = CyGUI.Controls.NumericValueType.NumericValueTypeLength;
 			this.numeditLineLength.ValueChanged += new System.EventHandler(this.OnVisualDataChanged);
 			// 
 			// label2

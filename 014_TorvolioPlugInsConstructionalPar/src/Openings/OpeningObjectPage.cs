@@ -198,7 +198,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.numElementFloorOffset.Size = ((System.Drawing.Size)(resources.GetObject("numElementFloorOffset.Size")));
 			this.numElementFloorOffset.TabIndex = ((int)(resources.GetObject("numElementFloorOffset.TabIndex")));
 			this.numElementFloorOffset.Value = 1D;
-			this.numElementFloorOffset.ValueType = CyGUI.Controls.NumericValueType.Length;
+			this.numElementFloorOffset.ValueType = CyGUI.Controls.NumericValueType.NumericValueTypeLength;
 			this.numElementFloorOffset.Visible = ((bool)(resources.GetObject("numElementFloorOffset.Visible")));
 			this.numElementFloorOffset.ValueChanged += new System.EventHandler(this.OnVisualSubParamChanged);
 			// 

@@ -450,7 +450,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.edtAngle.MinValue = 1.5708;
 			this.edtAngle.Name = "edtAngle";
 			this.edtAngle.Value = 1.5708;
-			this.edtAngle.ValueType = NumericValueType.Angle;
+			this.edtAngle.ValueType = NumericValueType.Degree;
 			this.grpDimensions.Controls.Add(this.lblExtendRight);
 			this.grpDimensions.Controls.Add(this.lblExtendLeft);
 			this.grpDimensions.Controls.Add(this.lblExtend);

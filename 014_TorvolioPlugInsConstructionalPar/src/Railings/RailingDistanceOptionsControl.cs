@@ -160,7 +160,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             resources.ApplyResources( this.distanceNumEd, "numDistance" );
             this.distanceNumEd.MinValue = -100;
             this.distanceNumEd.Name = "numDistance";
-            this.distanceNumEd.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.distanceNumEd.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             this.distanceNumEd.ValueChanging += new System.EventHandler(this.OnValueChanging);
             this.distanceNumEd.ValueChanged += new System.EventHandler(this.OnValueChanged);
             //

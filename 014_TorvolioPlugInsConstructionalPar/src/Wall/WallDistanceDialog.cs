@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             componentResourceManager.ApplyResources((object)this.edtDistance, "edtDistance");
             this.edtDistance.Name = "edtDistance";
             this.edtDistance.Value = 1.0;
-            this.edtDistance.ValueType = NumericValueType.Common;
+            this.edtDistance.ValueType = NumericValueType.Decimal;
             componentResourceManager.ApplyResources((object)this.lblDistance, "lblDistance");
             this.lblDistance.Name = "lblDistance";
             componentResourceManager.ApplyResources((object)this, "$this");

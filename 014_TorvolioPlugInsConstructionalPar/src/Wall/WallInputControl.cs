@@ -397,7 +397,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.numAngle.MinValue = -6.2831853071795862;
 			this.numAngle.Name = "numAngle";
 			this.numAngle.Value = 6.2831853071795862;
-			this.numAngle.ValueType = NumericValueType.Common;
+			this.numAngle.ValueType = NumericValueType.Double;
 			this.numAngle.ValueChanging += new EventHandler(this.numAngle_ValueChanging);
 			this.numAngle.ValueChanged += new EventHandler(this.numAngle_ValueChanged);
 			this.numDistance.BackColor = Color.Transparent;

@@ -709,7 +709,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       EditValueDialog editValueDialog = new EditValueDialog(0.0);
       editValueDialog.Description = Strings.strAdjustLevelDescription;
       editValueDialog.Title = Strings.mnuAdjustLevel;
-      editValueDialog.ValueType = NumericValueType.Common;
+      editValueDialog.ValueType = NumericValueType.Double;
       if (editValueDialog.ShowDialog((IWin32Window) Torvolio.CyCore.Application.MDIWindow) != DialogResult.OK)
         return;
       SolarAreaProperties props = this.Props;

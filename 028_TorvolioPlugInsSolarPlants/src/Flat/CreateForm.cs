@@ -689,7 +689,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             resources.ApplyResources(this.numLevelAbs, "numLevelAbs");
             this.numLevelAbs.MinValue = -100.0;
             this.numLevelAbs.Name = "numLevelAbs";
-            this.numLevelAbs.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numLevelAbs.ValueType = Torvolio.CyGUI.Controls.NumericValueType.wuUnit_m;
 
             // 
             // numLevelRel
@@ -699,7 +699,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             resources.ApplyResources(this.numLevelRel, "numLevelRel");
             this.numLevelRel.MinValue = -100.0;
             this.numLevelRel.Name = "numLevelRel";
-            this.numLevelRel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numLevelRel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.wuUnit_m;
 
             // 
             // numArea
@@ -709,7 +709,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
             resources.ApplyResources(this.numArea, "numArea");
             this.numArea.MaxValue = 1000000.0;
             this.numArea.Name = "numArea";
-            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Area;
+            this.numArea.ValueType = Torvolio.CyGUI.Controls.NumericValueType.wuUnit_m2;
 
             //
             // lblLevelAbs

@@ -244,7 +244,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel1, "numLevel1");
 			this.numLevel1.Name = "numLevel1";
 			this.numLevel1.Value = ((double)(0.127));
-			this.numLevel1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
+			this.numLevel1.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
 			this.numLevel1.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// numLevel2
@@ -254,7 +254,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel2, "numLevel2");
 			this.numLevel2.Name = "numLevel2";
 			this.numLevel2.Value = ((double)(0.1236));
-			this.numLevel2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
+			this.numLevel2.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
 			this.numLevel2.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// numLevel3
@@ -264,7 +264,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel3, "numLevel3");
 			this.numLevel3.Name = "numLevel3";
 			this.numLevel3.Value = ((double)(0.1109));
-			this.numLevel3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
+			this.numLevel3.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
 			this.numLevel3.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// lblLevel4
@@ -290,7 +290,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
 			resources.ApplyResources(this.numLevel4, "numLevel4");
 			this.numLevel4.Name = "numLevel4";
 			this.numLevel4.Value = ((double)(0.0891));
-			this.numLevel4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Currency;
+			this.numLevel4.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CurrencyValue;
 			this.numLevel4.ValueChanged += new System.EventHandler(this.valueChanged);
 			// 
 			// SolarParams

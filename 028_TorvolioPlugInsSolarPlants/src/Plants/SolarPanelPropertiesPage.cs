@@ -329,7 +329,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.edtDepth, "edtDepth");
             this.edtDepth.LabelWidth = 36;
             this.edtDepth.Name = "edtDepth";
-            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // edtHeight
             // 
@@ -337,7 +337,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.edtHeight, "edtHeight");
             this.edtHeight.LabelWidth = 36;
             this.edtHeight.Name = "edtHeight";
-            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // edtWidth
             // 
@@ -345,7 +345,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.edtWidth, "edtWidth");
             this.edtWidth.LabelWidth = 36;
             this.edtWidth.Name = "edtWidth";
-            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblHeight
             // 
@@ -388,7 +388,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             resources.ApplyResources(this.numPeakPower, "numPeakPower");
             this.numPeakPower.MaxValue = 10000;
             this.numPeakPower.Name = "numPeakPower";
-            this.numPeakPower.ValueType = NumericValueType.Power;
+            this.numPeakPower.ValueType = NumericValueType.CyPower;
             // 
             // catalogFileSelector
             // 

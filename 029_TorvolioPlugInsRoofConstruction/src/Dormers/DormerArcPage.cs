@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numHog.MinValue = -1000D;
             this.numHog.Name = "numHog";
             this.numHog.Value = 1D;
-            this.numHog.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHog.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
             this.numHog.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // numEavesOverhang
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numEavesOverhang.MinValue = -1000D;
             this.numEavesOverhang.Name = "numEavesOverhang";
             this.numEavesOverhang.Value = 1D;
-            this.numEavesOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numEavesOverhang.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
             this.numEavesOverhang.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // numEavesLevel
@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numEavesLevel.MinValue = -1000D;
             this.numEavesLevel.Name = "numEavesLevel";
             this.numEavesLevel.Value = 1D;
-            this.numEavesLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numEavesLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
             this.numEavesLevel.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // lblHog

@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
             this.numWidth.MinValue = -1000D;
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1D;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PositiveNumber;
             this.numWidth.Leave += new System.EventHandler(this.this_DialogPageChanged);
             // 
             // chkCappedWing

@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 			this.numGradientLeft.MinValue = -1000.0;
 			this.numGradientLeft.Name = "numGradientLeft";
 			this.numGradientLeft.Value = 1.0;
-			this.numGradientLeft.ValueType = NumericValueType.Common;
+			this.numGradientLeft.ValueType = NumericValueType.Double;
 			this.numGradientLeft.Leave += new EventHandler(this.numGradient_Leave);
 			resources.ApplyResources(this.label2, "label2");
 			this.label2.Name = "label2";
@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 			this.numGradientRight.MinValue = -1000.0;
 			this.numGradientRight.Name = "numGradientRight";
 			this.numGradientRight.Value = 1.0;
-			this.numGradientRight.ValueType = NumericValueType.Common;
+			this.numGradientRight.ValueType = NumericValueType.Double;
 			this.numGradientRight.Leave += new EventHandler(this.numGradient_Leave);
 			this.grpCommon.Controls.Add(this.numGradientLeft);
 			this.grpCommon.Controls.Add(this.label1);

@@ -263,7 +263,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtClearanceHeight, "edtClearanceHeight");
             this.edtClearanceHeight.Name = "edtClearanceHeight";
             this.edtClearanceHeight.Value = 1D;
-            this.edtClearanceHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtClearanceHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // edtParapetHeight
             // 
@@ -272,7 +272,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtParapetHeight, "edtParapetHeight");
             this.edtParapetHeight.Name = "edtParapetHeight";
             this.edtParapetHeight.Value = 1D;
-            this.edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtParapetHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // edtHeight
             // 
@@ -281,7 +281,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtHeight, "edtHeight");
             this.edtHeight.Name = "edtHeight";
             this.edtHeight.Value = 1D;
-            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // edtWidth
             // 
@@ -290,7 +290,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtWidth, "edtWidth");
             this.edtWidth.Name = "edtWidth";
             this.edtWidth.Value = 1D;
-            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblHeight
             // 
@@ -349,7 +349,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             resources.ApplyResources(this.edtRevealAngle, "numAngle");
             this.edtRevealAngle.Name = "numAngle";
             this.edtRevealAngle.Value = 1D;
-            this.edtRevealAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
+            this.edtRevealAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.AngleInDegree;
             // 
             // optRevealSide
             // 

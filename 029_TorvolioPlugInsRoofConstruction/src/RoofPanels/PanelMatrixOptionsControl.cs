@@ -214,7 +214,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             numDistanceY.BackColor = System.Drawing.Color.Transparent;
             resources.ApplyResources(numDistanceY, "numDistanceY");
             numDistanceY.Name = "numDistanceY";
-            numDistanceY.ValueType = NumericValueType.Common;
+            numDistanceY.ValueType = NumericValueType.Factor;
             numDistanceY.ValueChanging += UpdateTool;
             numDistanceY.ValueChanged += UpdateTool;
             // 
@@ -223,7 +223,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             numDistanceX.BackColor = System.Drawing.Color.Transparent;
             resources.ApplyResources(numDistanceX, "numDistanceX");
             numDistanceX.Name = "numDistanceX";
-            numDistanceX.ValueType = NumericValueType.Common;
+            numDistanceX.ValueType = NumericValueType.Factor;
             numDistanceX.ValueChanging += UpdateTool;
             numDistanceX.ValueChanged += UpdateTool;
             // 

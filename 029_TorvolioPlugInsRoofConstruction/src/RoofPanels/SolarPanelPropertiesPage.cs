@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtDepth.LabelWidth = 24;
 			resources.ApplyResources(this.edtDepth, "edtDepth");
 			this.edtDepth.Name = "edtDepth";
-			this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.edtDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
 			// 
 			// edtHeight
 			// 
@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtHeight.LabelWidth = 24;
 			resources.ApplyResources(this.edtHeight, "edtHeight");
 			this.edtHeight.Name = "edtHeight";
-			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.edtHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
 			// 
 			// edtWidth
 			// 
@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtWidth.LabelWidth = 24;
 			resources.ApplyResources(this.edtWidth, "edtWidth");
 			this.edtWidth.Name = "edtWidth";
-			this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.edtWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
 			// 
 			// lblHeight
 			// 
@@ -324,7 +324,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			this.edtDepthOffset.LabelWidth = 24;
 			resources.ApplyResources(this.edtDepthOffset, "edtDepthOffset");
 			this.edtDepthOffset.Name = "edtDepthOffset";
-			this.edtDepthOffset.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.edtDepthOffset.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Dimension;
 			// 
 			// lblPositionType
 			// 

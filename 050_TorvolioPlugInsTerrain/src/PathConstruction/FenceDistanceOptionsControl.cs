@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           resources.ApplyResources(this.numDistance, "numDistance");
           this.numDistance.MinValue = -100D;
           this.numDistance.Name = "numDistance";
-          this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+          this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DistanceSigned;
           this.numDistance.ValueChanging += new System.EventHandler(this.numDistance_ValueChanging);
           this.numDistance.ValueChanged += new System.EventHandler(this.numDistance_ValueChanged);
           // 

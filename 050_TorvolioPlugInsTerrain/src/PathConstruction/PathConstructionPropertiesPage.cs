@@ -146,7 +146,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		    this.numWidth.BackColor = System.Drawing.Color.Transparent;
 		    resources.ApplyResources(this.numWidth, "numWidth");
 		    this.numWidth.Name = "numWidth";
-		    this.numWidth.ValueType = CyGUI.Controls.NumericValueType.Length;
+		    this.numWidth.ValueType = CyGUI.Controls.NumericValueType.Linear;
 		    this.numWidth.ValueChanged += new System.EventHandler(this.numWidth_ValueChanged);
 		    // 
 		    // numHeight
@@ -154,7 +154,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		    this.numHeight.BackColor = System.Drawing.Color.Transparent;
 		    resources.ApplyResources(this.numHeight, "numHeight");
 		    this.numHeight.Name = "numHeight";
-		    this.numHeight.ValueType = CyGUI.Controls.NumericValueType.Length;
+		    this.numHeight.ValueType = CyGUI.Controls.NumericValueType.Linear;
 		    this.numHeight.ValueChanged += new System.EventHandler(this.numWidth_ValueChanged);
 		    // 
 		    // grpLayoutSettings
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		    this.numSegemtLength.BackColor = System.Drawing.Color.Transparent;
 		    resources.ApplyResources(this.numSegemtLength, "numSegemtLength");
 		    this.numSegemtLength.Name = "numSegemtLength";
-		    this.numSegemtLength.ValueType = CyGUI.Controls.NumericValueType.Length;
+		    this.numSegemtLength.ValueType = CyGUI.Controls.NumericValueType.Linear;
 		    // 
 		    // label1
 		    // 

@@ -223,7 +223,7 @@ namespace Torvolio.CyCore.Tools
             this.CtlDistance.MinValue = -100;
             this.CtlDistance.Name = A.PP.L(36653);
             this.CtlDistance.Value = 1D;
-            this.CtlDistance.ValueType = NumericValueType.Length;
+            this.CtlDistance.ValueType = NumericValueType.WorldLength;
             this.CtlDistance.ValueChanging += new EventHandler(this.CtlDistance_ValueChanging);
             this.CtlDistance.ValueChanged += new EventHandler(this.CtlDistance_ValueChanged);
 

@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.MinValue = 0.001D;
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblWidth
             // 
@@ -68,7 +68,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             resources.ApplyResources(this.numDepth, "numDepth");
             this.numDepth.MinValue = 0.001D;
             this.numDepth.Name = "numDepth";
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblDepth
             // 
@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MinValue = 0.001D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblHeight
             // 

@@ -259,7 +259,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			resources.ApplyResources(this.numBottomRadius, "numBottomRadius");
 			this.numBottomRadius.MinValue = 0.001D;
 			this.numBottomRadius.Name = "numBottomRadius";
-			this.numBottomRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numBottomRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// lblButtomRadius
 			// 
@@ -272,7 +272,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.MinValue = 0.001D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// lblHeight
 			// 
@@ -303,7 +303,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			this.numTopRadius.BackColor = System.Drawing.Color.Transparent;
 			resources.ApplyResources(this.numTopRadius, "numTopRadius");
 			this.numTopRadius.Name = "numTopRadius";
-			this.numTopRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numTopRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// lblSegments
 			// 

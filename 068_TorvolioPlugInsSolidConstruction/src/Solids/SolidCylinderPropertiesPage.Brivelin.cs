@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             resources.ApplyResources(this.numRadius, "numRadius");
             this.numRadius.MinValue = 0.001D;
             this.numRadius.Name = "numRadius";
-            this.numRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblRadius
             // 
@@ -68,7 +68,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.MinValue = 0.001D;
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             // 
             // lblHeight
             // 

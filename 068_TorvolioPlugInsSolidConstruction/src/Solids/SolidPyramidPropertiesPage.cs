@@ -245,7 +245,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numWidth, "numWidth");
 			this.numWidth.MinValue = 0.001D;
 			this.numWidth.Name = "numWidth";
-			this.numWidth.ValueType = NumericValueType.Length;
+			this.numWidth.ValueType = NumericValueType.Distance;
 			// 
 			// lblWidth
 			// 
@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numDepth, "numDepth");
 			this.numDepth.MinValue = 0.001D;
 			this.numDepth.Name = "numDepth";
-			this.numDepth.ValueType = NumericValueType.Length;
+			this.numDepth.ValueType = NumericValueType.Distance;
 			// 
 			// lblDepth
 			// 
@@ -271,7 +271,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numHeight, "numHeight");
 			this.numHeight.MinValue = 0.001D;
 			this.numHeight.Name = "numHeight";
-			this.numHeight.ValueType = NumericValueType.Length;
+			this.numHeight.ValueType = NumericValueType.Distance;
 			// 
 			// lblHeight
 			// 

@@ -230,7 +230,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			resources.ApplyResources(this.numRadius, "numRadius");
 			this.numRadius.MinValue = 0.001D;
 			this.numRadius.Name = "numRadius";
-			this.numRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numRadius.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// lblRadius
 			// 

@@ -232,7 +232,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numTorusRadius, "numTorusRadius");
 			this.numTorusRadius.MinValue = 0.001D;
 			this.numTorusRadius.Name = "numTorusRadius";
-			this.numTorusRadius.ValueType = NumericValueType.Length;
+			this.numTorusRadius.ValueType = NumericValueType.Distance;
 			// 
 			// lblTorusRadius
 			// 
@@ -291,7 +291,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			resources.ApplyResources(this.numTubeRadius, "numTubeRadius");
 			this.numTubeRadius.MinValue = 0.001D;
 			this.numTubeRadius.Name = "numTubeRadius";
-			this.numTubeRadius.ValueType = NumericValueType.Length;
+			this.numTubeRadius.ValueType = NumericValueType.Distance;
 			// 
 			// grpCommon
 			// 

@@ -606,7 +606,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numHeight.MinValue = 0.001D;
       this.numHeight.Name = "numHeight";
       this.numHeight.ShowNumericDropDown = false;
-      this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
       // 
       // numWidth
       // 
@@ -615,7 +615,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numWidth.MinValue = 0.001D;
       this.numWidth.Name = "numWidth";
       this.numWidth.ShowNumericDropDown = false;
-      this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
       // 
       // lblOrigin
       // 
@@ -634,7 +634,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numOriginY.MinValue = -100D;
       this.numOriginY.Name = "numOriginY";
       this.numOriginY.ShowNumericDropDown = false;
-      this.numOriginY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numOriginY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
       // 
       // numOriginX
       // 
@@ -643,7 +643,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       this.numOriginX.MinValue = -100D;
       this.numOriginX.Name = "numOriginX";
       this.numOriginX.ShowNumericDropDown = false;
-      this.numOriginX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numOriginX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
       // 
       // btnRotRight45
       // 

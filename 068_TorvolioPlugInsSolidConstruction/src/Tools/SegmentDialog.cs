@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 			this.numSegmentlength.Size = new System.Drawing.Size(87, 22);
 			this.numSegmentlength.TabIndex = 23;
 			this.numSegmentlength.Value = 0.5D;
-			this.numSegmentlength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numSegmentlength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Meter;
 			// 
 			// chkDisplayAgain
 			// 

@@ -304,7 +304,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
             resources.ApplyResources(this.numRowDistance, "numRowDistance");
             this.numRowDistance.MaxValue = 10000;
             this.numRowDistance.Name = "numRowDistance";
-            this.numRowDistance.ValueType = CyGUI.Controls.NumericValueType.Common;
+            this.numRowDistance.ValueType = CyGUI.Controls.NumericValueType.Double;
             // 
             // lbRowDistance
             // 

@@ -786,7 +786,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             resources.ApplyResources(this.numPeakPower, "numPeakPower");
             this.numPeakPower.MaxValue = 10000;
             this.numPeakPower.Name = "numPeakPower";
-            this.numPeakPower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Power;
+            this.numPeakPower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PowerShort;
             // 
             // lblDepth
             // 

@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             value.ApplyResources(numDistance, "numDistance");
             numDistance.MinValue = (-100.0);
             numDistance.Name = "numDistance";
-            numDistance.ValueType = NumericValueType.Length;
+            numDistance.ValueType = NumericValueType.LengthSpecial;
             numDistance.ValueChanging += new EventHandler(numDistance_ValueChanging);
             numDistance.ValueChanged += new EventHandler(numDistance_ValueChanged);
 

@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             this.numAngle.MaxValue = 6.2831853071795862D;
             this.numAngle.MinValue = -6.2831853071795862D;
             this.numAngle.Name = "numAngle";
-            this.numAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Angle;
+            this.numAngle.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Radian;
             this.numAngle.ValueChanging += new System.EventHandler(this.mNumAngle_ValueChanging);
             this.numAngle.ValueChanged += new System.EventHandler(this.mNumAngle_ValueChanged);
             // 

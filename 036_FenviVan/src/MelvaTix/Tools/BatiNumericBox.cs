@@ -26,7 +26,7 @@ namespace FenviVan.MelvaTix.Tools
          {
             switch (this.ValueType)
             {
-               case NumericValueType.Common:
+               case NumericValueType.Nothing:
                   return eRennotraNumericValueType.Nothing;
                case NumericValueType.Angle:
                   return eRennotraNumericValueType.Angle;
@@ -41,7 +41,7 @@ namespace FenviVan.MelvaTix.Tools
             switch (value)
             {
                case eRennotraNumericValueType.Nothing:
-                  this.ValueType = NumericValueType.Common;
+                  this.ValueType = NumericValueType.Nothing;
                   break;
                case eRennotraNumericValueType.Angle:
                   this.ValueType = NumericValueType.Angle;

@@ -1056,11 +1056,18 @@ namespace Torvolio.PrilaZo
                     switch (unitType)
                     {
                         case UnitType.Angle:
+                        case UnitType.AngleInDegree:
+                        case UnitType.Degree:
+                        case UnitType.Pitch:
+                        case UnitType.Radian:
+                        case UnitType.angle:
+                        case UnitType.vt_Angle:
                             desc = new UnitDescription(0, "Radians", "arc", 1d, 4);
                             break;
                         case UnitType.Common:
                         case UnitType.None:
                         case UnitType.Integer:
+                        case UnitType.Nothing:
                             desc = new UnitDescription(0, "None", "-", 1d, 0);
                             break;
                         case UnitType.Length:
@@ -1068,15 +1075,40 @@ namespace Torvolio.PrilaZo
                         case UnitType.WORLD_UNIT_LENGTH:
                         case UnitType.utLength:
                         case UnitType.Measure:
+                        case UnitType.Distance:
+                        case UnitType.DialogDistance:
+                        case UnitType.ModelDistance:
+                        case UnitType.Height:
+                        case UnitType.SpaceUnit:
+                        case UnitType.Measurement:
+                        case UnitType.LengthValue:
+                        case UnitType.LENGTH:
+                        case UnitType.length:
+                        case UnitType.CyDistance:
+                        case UnitType.Size:
+                        case UnitType.MeasurementInDefaultUnit:
+                        case UnitType.Length1:
+                        case UnitType.Linear:
+                        case UnitType.Meter:
+                        case UnitType.MetricLength:
+                        case UnitType.NumericValueTypeLength:
+                        case UnitType.UnsignedDistance:
+                        case UnitType.WallLength:
+                        case UnitType.WorldLength:
+                        case UnitType.vt_Distance:
+                        case UnitType.wuUnit_m:
+                        case UnitType.DistanceSigned:
                             desc = new UnitDescription(0, "Meter", "m", 1d, 3);
                             break;
                         case UnitType.MilliMeter:
+                        case UnitType.MillimeterValue:
                             // lengths in metres, presented in millimetres
                             m_Units[(int)unitType].Descriptions.Add(new UnitDescription(1, "Millimeter", "mm", 1000d, 1));
                             m_Units[(int)unitType].SetPresentationDescription((byte)1);
                             desc = new UnitDescription(0, "Meter", "m", 1d, 3);
                             break;
                         case UnitType.Percentage:
+                        case UnitType.Percent:
                             desc = new UnitDescription(0, "None", "-", 1d, 3);
                             break;
                         case UnitType.Density:
@@ -1089,6 +1121,7 @@ namespace Torvolio.PrilaZo
                             desc = new UnitDescription(0, "W/(m·K)", "W/(m·K)", 1d, 3);
                             break;
                         case UnitType.ThermalCapacity:
+                        case UnitType.SpecificHeat:
                             desc = new UnitDescription(0, "J/(kg·K)", "J/(kg·K)", 1d, 2);
                             break;
                         case UnitType.Stress:
@@ -1098,7 +1131,28 @@ namespace Torvolio.PrilaZo
                             // meaning for it is not shown.
                             desc = new UnitDescription(0, "KN/m²", "KN/m²", 1000d, 2);
                             break;
+                        case UnitType.Decimal2Places:
+                            desc = new UnitDescription(0, "None", "-", 1d, 2);
+                            break;
                         case UnitType.Ratio:
+                        case UnitType.Double:
+                        case UnitType.Decimal:
+                        case UnitType.Real:
+                        case UnitType.RealNumber:
+                        case UnitType.PositiveDouble:
+                        case UnitType.PositiveRealNumber:
+                        case UnitType.PositiveNumber:
+                        case UnitType.PositiveValue:
+                        case UnitType.Positive:
+                        case UnitType.NonNegative:
+                        case UnitType.Float:
+                        case UnitType.Floating:
+                        case UnitType.FloatingPort:
+                        case UnitType.Numeric:
+                        case UnitType.Value:
+                        case UnitType.Absolute:
+                        case UnitType.Factor:
+                        case UnitType.CyNumericValueType_Double:
                             desc = new UnitDescription(0, "None", "-", 1d, 3);
                             break;
                         case UnitType.Area:
@@ -1107,21 +1161,27 @@ namespace Torvolio.PrilaZo
                         case UnitType.WORLD_UNIT_AREA:
                         case UnitType.utAreaOrDimension:
                         case UnitType.eUTSize2:
+                        case UnitType.AreaUnits:
+                        case UnitType.wuUnit_m2:
+                        case UnitType.DistanceSquared:
                             desc = new UnitDescription(0, "SquareMeter", "m²", 1d, 2);
                             break;
                         case UnitType.Volume:
                         case UnitType.WORLD_UNIT_VOLUME:
                         case UnitType.utVolume:
                         case UnitType.eUTSize3:
+                        case UnitType.VolumeUnits:
                             desc = new UnitDescription(0, "CubicMeter", "m³", 1d, 2);
                             break;
                         case UnitType.Power:
+                        case UnitType.CyPower:
                             desc = new UnitDescription(0, "Watt", "W", 1d, 2);
                             break;
                         case UnitType.PeakPower:
                             desc = new UnitDescription(0, "Watt", "Wp", 1d, 2);
                             break;
                         case UnitType.Currency:
+                        case UnitType.CurrencyValue:
                             desc = new UnitDescription(0, "Euro", "€", 1d, 2);
                             break;
                         case UnitType.Energy:

@@ -239,7 +239,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numWidth.MinValue = -1000.0;
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1.0;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyNumericValueType_Double;
             // 
             // lblHeight
             // 
@@ -255,7 +255,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numHeight.MinValue = -1000.0;
             this.numHeight.Name = "numHeight";
             this.numHeight.Value = 1.0;
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyNumericValueType_Double;
             // 
             // ultraGroupBoxForm
             // 
@@ -450,7 +450,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numLenX.MinValue = -1000.0;
             this.numLenX.Name = "numLenX";
             this.numLenX.Value = 1.0;
-            this.numLenX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numLenX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.CyNumericValueType_Double;
             // 
             // labelLenX
             // 

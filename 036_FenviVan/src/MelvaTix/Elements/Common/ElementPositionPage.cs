@@ -419,7 +419,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numDistance.MinValue = -1000D;
             this.numDistance.Name = "numDistance";
             this.numDistance.Value = ((double)(1D));
-            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDistance.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MetricLength;
             this.numDistance.ValueChanged += new System.EventHandler(this.numDistance_ValueChanged);
             // 
             // labelDistance
@@ -436,7 +436,7 @@ namespace FenviVan.MelvaTix.Elements.Common
             this.numRefPlaneDist.MinValue = -1000D;
             this.numRefPlaneDist.Name = "numRefPlaneDist";
             this.numRefPlaneDist.Value = ((double)(1D));
-            this.numRefPlaneDist.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numRefPlaneDist.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MetricLength;
             // 
             // lblRefPlaneDist
             // 

@@ -121,7 +121,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			this.numRidgeHeight.MaxValue = 9999;
 			this.numRidgeHeight.Name = "numRidgeHeight";
 			this.numRidgeHeight.Value = 1;
-			this.numRidgeHeight.ValueType = NumericValueType.Length;
+			this.numRidgeHeight.ValueType = NumericValueType.Distance;
 			this.numRidgeHeight.Leave += new EventHandler(this.numRidgeHeight_Leave);
 			componentResourceManager.ApplyResources(this.ultraLabel1, "ultraLabel1");
 			this.ultraLabel1.Name = "ultraLabel1";

@@ -72,7 +72,7 @@ namespace DortaRo.Elements.Pages
       this.numRefPlaneDist.MaxValue = 1000;
       this.numRefPlaneDist.MinValue = -1000;
       this.numRefPlaneDist.Name = "numRefPlaneDist";
-      this.numRefPlaneDist.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numRefPlaneDist.ValueType = Torvolio.CyGUI.Controls.NumericValueType.UnsignedDistance;
       #endregion
       #region groupBoxPlacePoints
       this.groupBoxPlacePoints.Controls.Add(this.groupBox_Begin);

@@ -269,21 +269,21 @@ namespace Torvolio.PlugIns.Converter
             resources.ApplyResources(this.numThickness, "numThickness");
             this.numThickness.MaxValue = 1000;
             this.numThickness.Name = "numThickness";
-            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numThickness.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Numeric;
             // 
             // numWidth
             // 
             this.numWidth.BackColor = System.Drawing.Color.Transparent;
             resources.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = NumericValueType.Common;
+            this.numWidth.ValueType = NumericValueType.Numeric;
             // 
             // numHeight
             // 
             this.numHeight.BackColor = System.Drawing.Color.Transparent;
             resources.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
-            this.numHeight.ValueType = NumericValueType.Common;
+            this.numHeight.ValueType = NumericValueType.Numeric;
             // 
             // lblthickness
             // 

@@ -487,7 +487,7 @@ namespace Torvolio.PlugIns.Converter
 			componentResourceManager.ApplyResources(numShininess, "numShininess");
 			numShininess.MaxValue = 1.0;
 			numShininess.Name = "numShininess";
-			numShininess.ValueType = NumericValueType.Percentage;
+			numShininess.ValueType = NumericValueType.Percent;
 			componentResourceManager.ApplyResources(chkWeldMaterials, "chkWeldMaterials");
 			chkWeldMaterials.Name = "chkWeldMaterials";
 			chkWeldMaterials.UseVisualStyleBackColor = true;
@@ -496,7 +496,7 @@ namespace Torvolio.PlugIns.Converter
 			numDiffuseRateIfZero.MaxValue = 1.0;
 			numDiffuseRateIfZero.Name = "numDiffuseRateIfZero";
 			numDiffuseRateIfZero.Value = 0.5;
-			numDiffuseRateIfZero.ValueType = NumericValueType.Percentage;
+			numDiffuseRateIfZero.ValueType = NumericValueType.Percent;
 			componentResourceManager.ApplyResources(chkChangeDiffusePartIfZero, "chkChangeDiffusePartIfZero");
 			chkChangeDiffusePartIfZero.Name = "chkChangeDiffusePartIfZero";
 			chkChangeDiffusePartIfZero.UseVisualStyleBackColor = true;
@@ -505,7 +505,7 @@ namespace Torvolio.PlugIns.Converter
 			numSpecularRate.MaxValue = 1.0;
 			numSpecularRate.Name = "numSpecularRate";
 			numSpecularRate.Value = 0.1;
-			numSpecularRate.ValueType = NumericValueType.Percentage;
+			numSpecularRate.ValueType = NumericValueType.Percent;
 			componentResourceManager.ApplyResources(chkChangeSpecularRate, "chkChangeSpecularRate");
 			chkChangeSpecularRate.Name = "chkChangeSpecularRate";
 			chkChangeSpecularRate.UseVisualStyleBackColor = true;
@@ -525,7 +525,7 @@ namespace Torvolio.PlugIns.Converter
 			componentResourceManager.ApplyResources(numScale, "numScale");
 			numScale.Name = "numScale";
 			numScale.Value = 100.0;
-			numScale.ValueType = NumericValueType.Percentage;
+			numScale.ValueType = NumericValueType.Percent;
 			grpPlace.Controls.Add(optPlaceNone);
 			grpPlace.Controls.Add(optPlaceFloor);
 			grpPlace.Controls.Add(optPlaceFree);

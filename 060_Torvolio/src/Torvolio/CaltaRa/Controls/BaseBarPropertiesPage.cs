@@ -210,7 +210,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numStartY.Name = "numStartY";
       this.numStartY.Value = 1;
       // Double, so coordinates can hold fractions such as 2.5.
-      this.numStartY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+      this.numStartY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
       // 
       // numStartX
       // 
@@ -219,7 +219,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numStartX.MinValue = -100;
       this.numStartX.Name = "numStartX";
       this.numStartX.Value = 1;
-      this.numStartX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+      this.numStartX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
       // 
       // lblStartX
       // 
@@ -261,7 +261,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numEndY.MinValue = -100;
       this.numEndY.Name = "numEndY";
       this.numEndY.Value = 1;
-      this.numEndY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+      this.numEndY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
       // 
       // numEndX
       // 
@@ -270,7 +270,7 @@ namespace Torvolio.CaltaRa.Controls
       this.numEndX.MinValue = -100;
       this.numEndX.Name = "numEndX";
       this.numEndX.Value = 1;
-      this.numEndX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+      this.numEndX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
       // 
       // lblEndX
       // 

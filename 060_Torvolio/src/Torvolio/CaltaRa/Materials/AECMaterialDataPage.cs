@@ -281,7 +281,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numTemperatureStrainRatio, "numTemperatureStrainRatio");
             this.numTemperatureStrainRatio.MaxValue = 100000D;
             this.numTemperatureStrainRatio.Name = "numTemperatureStrainRatio";
-            this.numTemperatureStrainRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numTemperatureStrainRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.FloatingPort;
             // 
             // numPoissonRatio
             // 
@@ -291,7 +291,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numPoissonRatio, "numPoissonRatio");
             this.numPoissonRatio.MaxValue = 100000D;
             this.numPoissonRatio.Name = "numPoissonRatio";
-            this.numPoissonRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numPoissonRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.FloatingPort;
             // 
             // lblShearModulus
             // 
@@ -403,7 +403,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numSpecificThermalCapacity, "numSpecificThermalCapacity");
             this.numSpecificThermalCapacity.MaxValue = 100000D;
             this.numSpecificThermalCapacity.Name = "numSpecificThermalCapacity";
-            this.numSpecificThermalCapacity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ThermalCapacity;
+            this.numSpecificThermalCapacity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpecificHeat;
             // 
             // edtToken
             // 
@@ -436,7 +436,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numWeightDensity, "numWeightDensity");
             this.numWeightDensity.MaxValue = 100000D;
             this.numWeightDensity.Name = "numWeightDensity";
-            this.numWeightDensity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.WeightDensity;
+            this.numWeightDensity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DynamicViscosity;
             // 
             // lblWeightDensity
             // 

@@ -235,7 +235,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEditStoryHeight.MaxValue = 1000D;
             this.mEditStoryHeight.MinValue = 0.01;
             this.mEditStoryHeight.Name = "numStoryHeight";
-            this.mEditStoryHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.mEditStoryHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
             // 
             // mEditClearHeight
             // 
@@ -245,7 +245,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEditClearHeight.MaxValue = 1000D;
             this.mEditClearHeight.MinValue = 0.01;
             this.mEditClearHeight.Name = "numClearHeight";
-            this.mEditClearHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.mEditClearHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
             // 
             // chk_FewAutomaticHeight
             // 
@@ -265,7 +265,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewHeightLevel.MaxValue = 1000D;
             this.mEdit_FewHeightLevel.MinValue = -1000D;
             this.mEdit_FewHeightLevel.Name = "numLevel";
-            this.mEdit_FewHeightLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.mEdit_FewHeightLevel.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
             // 
             // lbl_FewHeight
             // 
@@ -279,7 +279,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewHeight.MaxValue = 1000D;
             this.mEdit_FewHeight.MinValue = 0.01;
             this.mEdit_FewHeight.Name = "numHeight";
-            this.mEdit_FewHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.mEdit_FewHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
             // 
             // uTextE_FewName
             // 
@@ -313,7 +313,7 @@ namespace Torvolio.CaltaRa.Model
             resources.ApplyResources(this.mEdit_FewFormHeight, "numPanelingThickness");
             this.mEdit_FewFormHeight.MaxValue = 1D;
             this.mEdit_FewFormHeight.Name = "numPanelingThickness";
-            this.mEdit_FewFormHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.mEdit_FewFormHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
 
             // 
             // mEdit_FewSkale
@@ -323,7 +323,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewSkale.MaxValue = 10D;
             this.mEdit_FewSkale.MinValue = 0.001D;
             this.mEdit_FewSkale.Name = "numFloorHeight";
-            this.mEdit_FewSkale.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.mEdit_FewSkale.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
             // 
             // lbl_FewDeckenGEDK
             // 
@@ -337,7 +337,7 @@ namespace Torvolio.CaltaRa.Model
             this.mEdit_FewDeckenGEDK.MaxValue = 10D;
             this.mEdit_FewDeckenGEDK.MinValue = 0.001D;
             this.mEdit_FewDeckenGEDK.Name = "numCeilingHeight";
-            this.mEdit_FewDeckenGEDK.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.mEdit_FewDeckenGEDK.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Decimal;
             // 
             // lbl_FewSkale
             // 

@@ -364,7 +364,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numSymbolHeight.MaxValue = 10000D;
             numSymbolHeight.Name = "numSymbolHeight";
             numSymbolHeight.Value = 0.3D;
-            numSymbolHeight.ValueType = NumericValueType.Length;
+            numSymbolHeight.ValueType = NumericValueType.Height;
             numSymbolHeight.ValueChanged += OnChangeProps;
             // 
             // numSymbolWidth
@@ -375,7 +375,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numSymbolWidth.MaxValue = 10000D;
             numSymbolWidth.Name = "numSymbolWidth";
             numSymbolWidth.Value = 0.3D;
-            numSymbolWidth.ValueType = NumericValueType.Length;
+            numSymbolWidth.ValueType = NumericValueType.Height;
             numSymbolWidth.ValueChanged += OnChangeProps;
             // 
             // lblSymbolLength
@@ -407,7 +407,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numPosZ.MaxValue = 10000D;
             numPosZ.Name = "numPosZ";
             numPosZ.Value = 0.3D;
-            numPosZ.ValueType = NumericValueType.Length;
+            numPosZ.ValueType = NumericValueType.Height;
             // 
             // lblPosZ
             // 
@@ -429,7 +429,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numHeight3D.MinValue = 0.0001D;
             numHeight3D.Name = "numHeight3D";
             numHeight3D.Value = 0.3D;
-            numHeight3D.ValueType = NumericValueType.Length;
+            numHeight3D.ValueType = NumericValueType.Height;
             numHeight3D.ValueChanging += OnChangeProps;
             numHeight3D.ValueChanged += OnChangeProps;
             // 
@@ -464,7 +464,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numWidth3D.MinValue = 0.0001D;
             numWidth3D.Name = "numWidth3D";
             numWidth3D.Value = 0.3D;
-            numWidth3D.ValueType = NumericValueType.Length;
+            numWidth3D.ValueType = NumericValueType.Height;
             numWidth3D.ValueChanging += OnChangeProps;
             numWidth3D.ValueChanged += OnChangeProps;
             // 
@@ -487,7 +487,7 @@ namespace Torvolio.PlugIns.PowerPlan
             numDepth3D.MinValue = 0.0001D;
             numDepth3D.Name = "numDepth3D";
             numDepth3D.Value = 0.3D;
-            numDepth3D.ValueType = NumericValueType.Length;
+            numDepth3D.ValueType = NumericValueType.Height;
             numDepth3D.ValueChanging += OnChangeProps;
             numDepth3D.ValueChanged += OnChangeProps;
             // 

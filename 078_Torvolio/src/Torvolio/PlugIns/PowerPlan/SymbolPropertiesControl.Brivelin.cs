@@ -182,7 +182,7 @@ namespace Torvolio.PlugIns.PowerPlan
             this.numLength3D.Size = new System.Drawing.Size(85, 21);
             this.numLength3D.TabIndex = 19;
             this.numLength3D.Value = 0.3;
-            this.numLength3D.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numLength3D.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MillimeterValue;
             // 
             // catalogObject
             // 
@@ -209,7 +209,7 @@ namespace Torvolio.PlugIns.PowerPlan
             this.numWidth3D.Size = new System.Drawing.Size(85, 21);
             this.numWidth3D.TabIndex = 21;
             this.numWidth3D.Value = 0.3;
-            this.numWidth3D.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth3D.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MillimeterValue;
             // 
             // lblHeight
             // 
@@ -249,7 +249,7 @@ namespace Torvolio.PlugIns.PowerPlan
             this.numSymbolHeight.Size = new System.Drawing.Size(85, 21);
             this.numSymbolHeight.TabIndex = 15;
             this.numSymbolHeight.Value = 0.3;
-            this.numSymbolHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numSymbolHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MillimeterValue;
             // 
             // label5
             // 
@@ -292,7 +292,7 @@ namespace Torvolio.PlugIns.PowerPlan
             this.numSymbolWidth.Size = new System.Drawing.Size(85, 21);
             this.numSymbolWidth.TabIndex = 17;
             this.numSymbolWidth.Value = 0.3;
-            this.numSymbolWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numSymbolWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MillimeterValue;
             // 
             // lblSymbolLength
             // 

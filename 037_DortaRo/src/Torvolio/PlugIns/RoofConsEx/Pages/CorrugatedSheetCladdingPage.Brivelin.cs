@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             numWidthTop.LabelWidth = 24;
             resources.ApplyResources(numWidthTop, "numWidthTop");
             numWidthTop.Name = "numWidthTop";
-            numWidthTop.ValueType = NumericValueType.Length;
+            numWidthTop.ValueType = NumericValueType.LENGTH;
             // 
             // lbLedgesWidthTop
             // 
@@ -128,7 +128,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             numHightLedges.LabelWidth = 24;
             resources.ApplyResources(numHightLedges, "numHightLedges");
             numHightLedges.Name = "numHightLedges";
-            numHightLedges.ValueType = NumericValueType.Length;
+            numHightLedges.ValueType = NumericValueType.LENGTH;
             // 
             // lbHightLedges
             // 
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             numWidth.LabelWidth = 24;
             resources.ApplyResources(numWidth, "numWidth");
             numWidth.Name = "numWidth";
-            numWidth.ValueType = NumericValueType.Length;
+            numWidth.ValueType = NumericValueType.LENGTH;
             // 
             // lbWidth
             // 

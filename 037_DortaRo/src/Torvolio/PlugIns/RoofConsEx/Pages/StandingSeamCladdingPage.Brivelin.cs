@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             numSegmentWidth.LabelWidth = 24;
             resources.ApplyResources(numSegmentWidth, "numSegmentWidth");
             numSegmentWidth.Name = "numSegmentWidth";
-            numSegmentWidth.ValueType = NumericValueType.Length;
+            numSegmentWidth.ValueType = NumericValueType.LENGTH;
             // 
             // lbLedgesWidthTop
             // 
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             numHightLedges.LabelWidth = 24;
             resources.ApplyResources(numHightLedges, "numHightLedges");
             numHightLedges.Name = "numHightLedges";
-            numHightLedges.ValueType = NumericValueType.Length;
+            numHightLedges.ValueType = NumericValueType.LENGTH;
             // 
             // lbHightLedges
             // 

@@ -249,7 +249,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numWidth.LabelWidth = 24;
             resource.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
             // 
             // lbWidth
             // 
@@ -290,7 +290,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numWidthLower.LabelWidth = 24;
             resource.ApplyResources(this.numWidthLower, "numWidthLower");
             this.numWidthLower.Name = "numWidthLower";
-            this.numWidthLower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidthLower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
             // 
             // label3
             // 
@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numSegWidth.LabelWidth = 24;
             resource.ApplyResources(this.numSegWidth, "numSegWidth");
             this.numSegWidth.Name = "numSegWidth";
-            this.numSegWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numSegWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
             // 
             // lbSegWidth
             // 
@@ -323,7 +323,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numWidthTop.LabelWidth = 24;
             resource.ApplyResources(this.numWidthTop, "numWidthTop");
             this.numWidthTop.Name = "numWidthTop";
-            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidthTop.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
             // 
             // lbLedgesWidthTop
             // 
@@ -336,7 +336,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             this.numHightLedges.LabelWidth = 24;
             resource.ApplyResources(this.numHightLedges, "numHightLedges");
             this.numHightLedges.Name = "numHightLedges";
-            this.numHightLedges.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHightLedges.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Measurement;
             // 
             // lbHightLedges
             // 

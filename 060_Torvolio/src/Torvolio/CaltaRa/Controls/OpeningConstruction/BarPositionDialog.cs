@@ -345,7 +345,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 			this.numValue.MaxValue = 1D;
 			this.numValue.Name = "numValue";
 			this.numValue.Value = 0.5D;
-			this.numValue.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numValue.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblValue
 			// 

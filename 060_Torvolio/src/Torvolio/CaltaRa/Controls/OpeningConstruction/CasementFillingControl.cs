@@ -192,7 +192,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 			this.numDepth.MaxValue = 1D;
 			this.numDepth.Name = "numDepth";
 			this.numDepth.Value = 1D;
-			this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.WallLength;
 			this.numDepth.ValueChanged += new System.EventHandler(this.OnValueChanged);
 			// 
 			// lblFillingType

@@ -264,7 +264,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
       this.numElementHeight.Name = "numElementHeight";
       this.numElementHeight.Size = new System.Drawing.Size(92, 21);
       this.numElementHeight.TabIndex = 8;
-      this.numElementHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numElementHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MeasurementInDefaultUnit;
       this.numElementHeight.ValueChanged += new System.EventHandler(this.UpdateDialogHandler);
       // 
       // label1
@@ -295,7 +295,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
       this.numElementWidth.Name = "numElementWidth";
       this.numElementWidth.Size = new System.Drawing.Size(92, 21);
       this.numElementWidth.TabIndex = 5;
-      this.numElementWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numElementWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MeasurementInDefaultUnit;
       this.numElementWidth.ValueChanged += new System.EventHandler(this.UpdateDialogHandler);
       // 
       // lblDistanceX
@@ -317,7 +317,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
       this.numDistanceY.Name = "numDistanceY";
       this.numDistanceY.Size = new System.Drawing.Size(92, 21);
       this.numDistanceY.TabIndex = 3;
-      this.numDistanceY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numDistanceY.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MeasurementInDefaultUnit;
       this.numDistanceY.ValueChanged += new System.EventHandler(this.UpdateDialogHandler);
       // 
       // numDistanceX
@@ -329,7 +329,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
       this.numDistanceX.Name = "numDistanceX";
       this.numDistanceX.Size = new System.Drawing.Size(92, 21);
       this.numDistanceX.TabIndex = 1;
-      this.numDistanceX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+      this.numDistanceX.ValueType = Torvolio.CyGUI.Controls.NumericValueType.MeasurementInDefaultUnit;
       this.numDistanceX.ValueChanged += new System.EventHandler(this.UpdateDialogHandler);
       // 
       // grpRowSettings

@@ -601,7 +601,7 @@ namespace Torvolio.CaltaRa.Elements.InternalCladding
             this.nedWidth.LabelWidth = 24;
             resources.ApplyResources(this.nedWidth, "edtWidth");
             this.nedWidth.Name = "edtWidth";
-            this.nedWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.nedWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.NonNegative;
             // 
             // lblWidth
             // 

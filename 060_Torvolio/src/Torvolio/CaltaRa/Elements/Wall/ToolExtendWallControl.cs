@@ -119,7 +119,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             this.edtLength.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Always;
             resources.ApplyResources(this.edtLength, "edtLength");
             this.edtLength.Name = "edtLength";
-            this.edtLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             this.edtLength.ValueChanging += new System.EventHandler(this.edtLength_ValueChanging);
             this.edtLength.ValueChanged += new System.EventHandler(this.edtLength_ValueChanged);
             // 

@@ -112,7 +112,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			resources.ApplyResources(this.numLength, "numLength");
 			this.numLength.MaxValue = 10000D;
 			this.numLength.Name = "numLength";
-			this.numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+			this.numLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
 			// 
 			// WirePropertiesPage
 			// 

@@ -330,7 +330,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
             this.numCountSegments.MinValue = 3;
             this.numCountSegments.Name = "numCountSegments";
             this.numCountSegments.Value = 6;
-            this.numCountSegments.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numCountSegments.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Integer;
             this.numCountSegments.ValueChanged += new System.EventHandler(this.DataChanged);
             // 
             // lblDiameter
