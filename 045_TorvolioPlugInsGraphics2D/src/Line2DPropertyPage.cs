@@ -247,19 +247,19 @@ public class Line2DPropertyPage : CyUserDialogPage
 
 	private void cboPenWidth_PenWidthChanged(object sender, PenWidthChangedEventArgs e)
 	{
-		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
+		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.ValueChanged, e));
 	}
 
 	private void dialogPageControl_ValueChanged(object sender, EventArgs e)
 	{
-		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
+		OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.ValueChanged, e));
 	}
 
 	private void Command_ValueChanged(object sender, EventArgs e)
 	{
 		if (!updatingDialogData)
 		{
-			OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
+			OnDialogPageChanged(sender, new CyDialogChangeEventArgs(DialogChangeReason.ValueChanged, e));
 		}
 	}
 

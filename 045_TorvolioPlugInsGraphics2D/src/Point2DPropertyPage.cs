@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
     private void OnControlChanged(object sender, System.EventArgs e)
     {
-      this.OnDialogPageChanged(sender, (System.EventArgs) new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, e));
+      this.OnDialogPageChanged(sender, (System.EventArgs) new CyDialogChangeEventArgs(DialogChangeReason.OnInput, e));
     }
   }
 }

@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     previewOpening = new BaseWindowConstruction(null, null, opening?.Transformation, Vector3.unitY, Data.DialogDataObjects, true);
                 }
             } else {
-                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, new EventArgs());
+                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.Refresh, new EventArgs());
                 previewOpening.ApplyDataToObject(Data.DialogDataObjects, changeArgs);
             }
             previewInitialized = true;
@@ -456,7 +456,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 transform.Matrix.CopyValuesFrom(wallInverseMatrix);
                 previewOpening = new BaseWindowConstruction(null, null, new Transform3D(transform), Vector3.negativeUnitY, Data.DialogDataObjects, true);
             } else {
-                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.VisualParamChanged, new EventArgs());
+                CyDialogChangeEventArgs changeArgs = new CyDialogChangeEventArgs(DialogChangeReason.Refresh, new EventArgs());
                 previewOpening.ApplyDataToObject(Data.DialogDataObjects, changeArgs);
             }
             openingVisual = previewOpening.CreateVisualizationObject();

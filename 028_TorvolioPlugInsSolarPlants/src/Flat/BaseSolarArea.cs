@@ -93,11 +93,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
       {
         switch (eventArgs.EventArgs.Reason)
         {
-          case DialogChangeReason.FinishingDialog:
+          case DialogChangeReason.Valid:
             this.ConstructSolidGeometry();
             this.visualizationObject = this.CreateVisualizationObject();
             break;
-          case DialogChangeReason.ApplyData:
+          case DialogChangeReason.Update:
             this.UpdateVisualizationObject();
             break;
         }

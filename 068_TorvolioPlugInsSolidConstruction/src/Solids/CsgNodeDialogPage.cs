@@ -39,7 +39,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			if (solidProps != null)
 			{
 				solidProps.SelectedNode = treeNode;
-				CyDialogChangeEventArgs changes					= new CyDialogChangeEventArgs(DialogChangeReason.VisualHelperChanged, psea);
+				CyDialogChangeEventArgs changes					= new CyDialogChangeEventArgs(DialogChangeReason.NodeSelected, psea);
 				(changes as CyDialogChangeEventArgs).Data		= treeNode;
 				OnDialogPageChanged(this, changes);
 			}

@@ -135,7 +135,7 @@ public class SolidConstructionPropertiesPage : CyUserDialogPage
 			// Clearing the selected node before raising NodeSelected tells listeners that no CSG
 			// node is selected while this page is shown.
 			sp.SelectedNode = null;
-			OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.VisualHelperChanged, psea));
+			OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.NodeSelected, psea));
 		}
 	}
 	#endregion //Constructor, Init

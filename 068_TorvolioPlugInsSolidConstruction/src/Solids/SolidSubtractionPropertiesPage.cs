@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 				// Clearing the selected node on activation, then raising a change, lets listeners
 				// react to this page being shown.
 				subtractionProps.SelectedNode = null;
-				OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.VisualHelperChanged, psea));
+				OnDialogPageChanged(this, new CyDialogChangeEventArgs(DialogChangeReason.DialogPageActivated, psea));
 			}
 		}
 

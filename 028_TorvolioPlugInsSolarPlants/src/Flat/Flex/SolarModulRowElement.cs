@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.FinishingDialog:
+				case DialogChangeReason.OK:
 				{
 					// OK rebuilds the solid geometry and replaces the visualization node, while
 					// Apply only refreshes the existing one.
@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
 					visualizationObject = this.CreateVisualizationObject();
 					break;
 				}
-				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.Apply:
 				{
 					UpdateVisualizationObject();
 					break;

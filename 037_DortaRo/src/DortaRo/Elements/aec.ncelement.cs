@@ -183,14 +183,14 @@ namespace DortaRo.Elements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.NonVisualParamChanged:
+                    case DialogChangeReason.ResetFireSurface:
                         this.UpdateFireSurface();
                         break;
 
-                    case DialogChangeReason.Unknown:
+                    case DialogChangeReason.UserDataTable:
                         break;
 
-                    case DialogChangeReason.VisualParamChanged:
+                    case DialogChangeReason.Other:
                         this.ConstructSolidGeometry();
                         this.visualizationObject = this.CreateVisualizationObject();
                         break;

@@ -198,10 +198,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
       }
       switch (eventArgs.EventArgs.Reason)
       {
-        case DialogChangeReason.TextureTransformed:
+        case DialogChangeReason.OnVisualize:
           OnChangeTextureRepresentation();
           break;
-        case DialogChangeReason.VisualParamChanged:
+        case DialogChangeReason.UserChanges:
           ConstructSolidGeometry();
           visualizationObject = CreateVisualizationObject();
           break;

@@ -91,14 +91,14 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.MaterialChanged:
+                case DialogChangeReason.MaterialsUpdated:
                     // A material-only change updates the existing scene nodes and leaves the
                     // geometry alone.
                     this.UpdateVisualMaterials();
                     break;
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.AttributesUpdated:
                     break;
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.All:
                     this.ConstructSolidGeometry();
                     this.visualizationObject = CreateVisualizationObject();
                     break;

@@ -124,14 +124,14 @@
                     {
                         // Geometry changes rebuild the solid and replace the scene node, because
                         // the old node still holds the previous shape.
-                        case DialogChangeReason.VisualParamChanged:
+                        case DialogChangeReason.BaseProperties:
                             ConstructSolidGeometry();
                             visualizationObject = CreateVisualizationObject();
                             break;
 
                         // Display-only changes keep the geometry and refresh the existing
                         // visualization.
-                        case DialogChangeReason.VisualHelperChanged:
+                        case DialogChangeReason.Display:
                             UpdateVisualizationObject();
                             break;
                     }

@@ -118,13 +118,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.ApplyData:
+                    case DialogChangeReason.Apply:
                         this.ConstructSolidGeometry();
                         this.visualizationObject = this.CreateVisualizationObject();
                         break;
                     // ReApply keeps the geometry and only refreshes the materials on the existing
                     // scene nodes.
-                    case DialogChangeReason.MaterialChanged:
+                    case DialogChangeReason.ReApply:
                         this.UpdateVisuObject();
                         break;
 

@@ -213,18 +213,18 @@ namespace DortaRo.Elements.BarElements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                case DialogChangeReason.ApplyData:
+                case DialogChangeReason.Apply:
                 {
                     ConstructSolidGeometry();
                     visualizationObject = CreateVisualizationObject();
                     break;
                 }
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.Style:
                 {
                     UpdateChildMaterialsMine();
                     break;
                 }
-                case DialogChangeReason.FinishingDialog:
+                case DialogChangeReason.Cancel:
                 {
                     break;
                 }

@@ -139,16 +139,16 @@ namespace Torvolio.CaltaRa.Elements
 
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.Unknown:
+                case DialogChangeReason.Initialization:
             UpdateGeometry ();
                 break;
-                case DialogChangeReason.ApplyData:
+                case DialogChangeReason.Defaults:
                     {
                         // Defaults only reset the display materials; geometry is left as it is.
                         ResetVisualizationMaterials ();
                         break;
                     }
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.DataChanged:
                     {
                         break;
                     }

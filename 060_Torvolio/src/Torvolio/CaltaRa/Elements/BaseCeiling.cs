@@ -306,7 +306,7 @@ namespace Torvolio.CaltaRa.Elements
 
             switch (args.Reason)
             {
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.LayoutChanged:
                     ConstructSolidGeometry();
                     this.visualizationObject = CreateVisualizationObject();
                     break;
@@ -318,12 +318,12 @@ namespace Torvolio.CaltaRa.Elements
 
                 // A line change refreshes only materials and the existing scene node; the solids
                 // are not rebuilt.
-                case DialogChangeReason.VisualSubParamChanged:
+                case DialogChangeReason.LineChanged:
                     this.CeilingProps.Material.UpdateVisuMaterials(this.visualizationMaterials);
                     UpdateVisualizationObject();
                     break;
 
-                case DialogChangeReason.VisualHelperChanged:
+                case DialogChangeReason.HeightChanged:
                     UpdateVisualizationObject();
                     break;
             }

@@ -290,13 +290,13 @@ namespace Torvolio.CaltaRa.Elements
 
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.ObjectChanged:
                     // Update visualization object
                     UpdateVisualizationObject();
                     break;
 
                 // Reshaping changes only the geometry, so stories and height are not recalculated.
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.ObjectReshaped:
                     ConstructSolidGeometry();
 
                     // Recreate visualization object

@@ -157,8 +157,8 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.ApplyData:
-				case DialogChangeReason.Unknown:
+				case DialogChangeReason.Applied:
+				case DialogChangeReason.Reset:
 				{
 					// Position and height are updated only when the cut-out's own settings were
 					// applied or reset.

@@ -352,17 +352,17 @@ namespace Torvolio.CaltaRa.Elements
             // otherwise update the door depending on the reason for the change
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.PropertiesChanged:
                     // Solids are rebuilt only when the update level is at least
                     // 300 (medium). Lower levels just re-place the existing geometry.
                     UpdateDoor(false, eventArgs.EventArgs.UpdateLevel >= 300, false);
                     break;
 
-                case DialogChangeReason.VisualHelperChanged:
+                case DialogChangeReason.ObjectChanged:
                     UpdateDoor(true, true, false);
                     break;
 
-                case DialogChangeReason.Unknown:
+                case DialogChangeReason.Reinit:
                     //  Nothingsymbol to do. The object is automatically initialized and updated, in the case the user changes its properties
                     break;
 
@@ -373,7 +373,7 @@ namespace Torvolio.CaltaRa.Elements
                     UpdateVisualizationObjectMaterials();
                     break;
 
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.VisuChanged:
                     UpdateVisualizationObjectMaterials();
                     break;
             }

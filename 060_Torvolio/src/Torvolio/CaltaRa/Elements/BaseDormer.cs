@@ -440,10 +440,10 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				// While the dialog input is invalid, only the visualization is refreshed and the
 				// geometry is left as it is.
-				case DialogChangeReason.Unknown:
+				case DialogChangeReason.ValidationError:
 					UpdateVisuObject();
 					break;
-				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.ValidationSuccessful:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;

@@ -203,7 +203,7 @@ namespace Torvolio.CaltaRa.Elements
 				case DialogChangeReason.NonVisualParamChanged:
 					UpdateVisualizationObject();
 					return;
-				case DialogChangeReason.VisualSubParamChanged:
+				case DialogChangeReason.Geometry:
 					this.ConstructSolidGeometry();
 					visualizationObject = this.CreateVisualizationObject();
 					return;

@@ -196,8 +196,8 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.ApplyData:
-				case DialogChangeReason.FinishingDialog:
+				case DialogChangeReason.OK:
+				case DialogChangeReason.Cancel:
 					{
 						// A dialog close with no data is treated as a full property change.
 						UpdateHole(eventArgs.Data == null || eventArgs.Data is BaseHoleProperties, true);

@@ -103,12 +103,12 @@ namespace Torvolio.CaltaRa.Elements
 				// the visual only, and Interactive and all other reasons change nothing.
 				default:
 					return;
-				case Torvolio.CyGUI.Base.DialogChangeReason.NonVisualParamChanged:
+				case Torvolio.CyGUI.Base.DialogChangeReason.DialogDataChange:
 					break;
-				case Torvolio.CyGUI.Base.DialogChangeReason.VisualParamChanged:
+				case Torvolio.CyGUI.Base.DialogChangeReason.PreviewInit:
 					UpdateVisualizationObject();
 					return;
-				case Torvolio.CyGUI.Base.DialogChangeReason.VisualHelperChanged:
+				case Torvolio.CyGUI.Base.DialogChangeReason.Interactive:
 					return;
 			}
 			ConstructSolidGeometry();

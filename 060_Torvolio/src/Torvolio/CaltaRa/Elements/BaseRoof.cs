@@ -197,18 +197,18 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.FinishingDialog:
+				case DialogChangeReason.LeavePage:
 				{
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
 				}
-				case DialogChangeReason.NonVisualParamChanged:
+				case DialogChangeReason.ControlState:
 				{
 					UpdateVisuObject();
 					break;
 				}
-				case DialogChangeReason.VisualParamChanged:
+				case DialogChangeReason.PreviewData:
 				{
 					break;
 				}

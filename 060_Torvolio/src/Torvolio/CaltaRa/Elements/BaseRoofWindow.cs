@@ -161,13 +161,13 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.NonVisualParamChanged:
+				case DialogChangeReason.ValueModified:
 					this.UpdateRoofWindow(true, true, false);
 					break;
 
 				// DataModified skips the file reload and only rebuilds the solid; any other reason
 				// does nothing here.
-				case DialogChangeReason.VisualHelperChanged:
+				case DialogChangeReason.DataModified:
 					this.UpdateRoofWindow(false, true, false);
 					break;
 			}

@@ -194,10 +194,10 @@ namespace Torvolio.CaltaRa.Elements
                 // A change of property set switches sizes and offsets but not the file, so only
                 // the solid is rebuilt; a parameter change may name a new file and therefore
                 // reloads it.
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.PropSetType:
                     UpdateSolarPanel(false, true, false);
                     break;
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.ParameterChanged:
                     UpdateSolarPanel(true, true, false);
                     break;
             }

@@ -128,10 +128,10 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.NonVisualParamChanged:
+				case DialogChangeReason.ValueChanged:
 					UpdateSolarPlant(true, true, true, false);
 					break;
-				case DialogChangeReason.VisualParamChanged:
+				case DialogChangeReason.ImageChanged:
 					UpdateSolarPlant(false, false, true, false);
 					break;
 			}

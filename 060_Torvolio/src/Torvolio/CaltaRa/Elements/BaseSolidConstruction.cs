@@ -194,7 +194,7 @@ namespace Torvolio.CaltaRa.Elements
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.NonVisualParamChanged:   // Tree selection has been changed.
+                case DialogChangeReason.SelectionChanged:   // Tree selection has been changed.
                     solidProps.SelectedNode = eventArgs.EventArgs.Data as CsgTreeNode;
                     if (this.visualizationObject == null)
                         this.visualizationObject = this.GetVisualizationObject();
@@ -207,7 +207,7 @@ namespace Torvolio.CaltaRa.Elements
                 case DialogChangeReason.VisualParamChanged:              // Color has been changed.
                     this.UpdateVisualizationObject();
                     break;
-                case DialogChangeReason.MaterialChanged:           // Material has been changed.
+                case DialogChangeReason.Material:           // Material has been changed.
                     // A material change renumbers the visual material indices, so the whole
                     // geometry and 3D node must be recreated rather than just updated.
                     this.visualizationMaterials.Clear();

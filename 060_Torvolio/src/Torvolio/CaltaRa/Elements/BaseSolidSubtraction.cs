@@ -116,7 +116,7 @@ namespace Torvolio.CaltaRa.Elements {
 			case DialogChangeReason.MaterialChanged:
 				UpdateVisualizationObject();
 				break;
-			case DialogChangeReason.NonVisualParamChanged:
+			case DialogChangeReason.Properties:
 				visualizationMaterials.Clear();
 				solidProps.Materials.ResetVisuMaterialIndices();
 				solidProps.Materials.UpdateVisuMaterials(visualizationMaterials);
@@ -128,7 +128,7 @@ namespace Torvolio.CaltaRa.Elements {
 				break;
 			// Only the selection in the tree changed, so geometry is kept and just the helper box
 			// lines are cleared and redrawn for the new selection.
-			case DialogChangeReason.VisualParamChanged:
+			case DialogChangeReason.SolidTree:
 				solidProps.SelectedNode = eventArgs.EventArgs.Data as CsgTreeNode;
 				if (visualizationObject == null) {
 					visualizationObject = GetVisualizationObject();

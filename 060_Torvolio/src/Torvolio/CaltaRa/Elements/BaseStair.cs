@@ -147,11 +147,11 @@ namespace Torvolio.CaltaRa.Elements
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.PreviewBtn:
                     this.UpdateVisualizationObject();
                     return;
 
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.DataBtn:
                     this.ConstructSolidGeometry();
                     this.visualizationObject = 
                         this.CreateVisualizationObject();

@@ -231,7 +231,7 @@ namespace Torvolio.CaltaRa.Elements {
                         break;
                     }
                 // If the data changed, the geometry and the visualization object are rebuilt
-                case DialogChangeReason.NonVisualParamChanged: {
+                case DialogChangeReason.Data: {
                         ConstructSolidGeometry();
                         visualizationObject = CreateVisualizationObject();
                         break;

@@ -295,12 +295,12 @@ namespace Torvolio.CaltaRa.Elements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.VisualParamChanged:
+                    case DialogChangeReason.AppearanceChanged:
                         this.ConstructSolidGeometry();
                         this.visualizationObject = this.CreateVisualizationObject();
                         break;
 
-                    case DialogChangeReason.NonVisualParamChanged:
+                    case DialogChangeReason.ValueChanged:
                         this.UpdateVisualizationObject();
                         break;
                 }

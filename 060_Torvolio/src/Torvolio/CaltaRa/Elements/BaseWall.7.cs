@@ -1027,10 +1027,10 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				switch (eventArgs.EventArgs.Reason)
 				{
-						case DialogChangeReason.NonVisualParamChanged:
+						case DialogChangeReason.NewProperty:
 							UpdateGeometry();
 							break;
-						case DialogChangeReason.VisualHelperChanged:
+						case DialogChangeReason.TranslateProperty:
 							UpdateVisualizationObject();
 							break;
 				}

@@ -206,22 +206,22 @@ namespace Torvolio.CaltaRa.Elements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.NonVisualParamChanged:
+                    case DialogChangeReason.ChangedSingleValue:
                         // A single value change reconstructs geometry only at update level 300 or
                         // higher. Below that the scene is only transformed.
                         this.UpdateWindow(false, (eventArgs.EventArgs.UpdateLevel >= 300), false);
                         break;
-                    case DialogChangeReason.VisualParamChanged:
+                    case DialogChangeReason.ChangedMultipleValues:
                         this.UpdateWindow(true, true, false);
                         break;
-                    case DialogChangeReason.MaterialChanged:
+                    case DialogChangeReason.ChangedList:
                         // A list change only remaps materials without rebuilding geometry. This
                         // assumes both property sets exist.
                         this.SillProps.Materials.UpdateVisuMaterials(this.visualizationMaterials);
                         this.AdditionalElementsProps.Materials.UpdateVisuMaterials(this.visualizationMaterials);
                         this.UpdateSceneMaterials();
                         break;
-                    case DialogChangeReason.Unknown:
+                    case DialogChangeReason.ResetValues:
                         this.UpdateSceneMaterials();
                         break;
                 }

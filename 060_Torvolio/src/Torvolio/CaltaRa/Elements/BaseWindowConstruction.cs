@@ -158,18 +158,18 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				switch (eventArgs.EventArgs.Reason)
 				{
-					case DialogChangeReason.NonVisualParamChanged:
+					case DialogChangeReason.EditLast:
 						// indifferent change => update material if desired
 						UpdateWindowConstruction(false, eventArgs.EventArgs.UpdateLevel >= 300);
 						break;
-					case DialogChangeReason.VisualSubParamChanged:
+					case DialogChangeReason.CopyLast:
 						UpdateWindowConstruction(eventArgs.EventArgs.UpdateLevel >= 500, true);
 						break;
-					case DialogChangeReason.TextureTransformed:
+					case DialogChangeReason.ReferenceChange:
 						// texture transformation changed => update texture transformations
 						SetupMaterialVisuals();
 						break;
-					case DialogChangeReason.VisualHelperChanged:
+					case DialogChangeReason.CursorMove:
 						// account for changed texture transforms
 						SetupMaterialVisuals();
 						break;

@@ -150,13 +150,13 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       {
         switch (eventArgs.EventArgs.Reason)
         {
-          case DialogChangeReason.ApplyData:
+          case DialogChangeReason.Mutation:
             // Either new input parameters (i.e. new geometry) or transformation changed.
             ConstructSolidGeometry();
             visualizationObject = CreateVisualizationObject();
             break;
 
-          case DialogChangeReason.TextureTransformed:
+          case DialogChangeReason.TransformationOnly:
             // Transformation only for visualization changed.
             this.UpdateVisualizationObject();
             break;

@@ -365,7 +365,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 
 				// The scene is rebuilt only on a data transfer; other changes just update the
 				// preview element.
-				if ( eventArgs.Reason == DialogChangeReason.VisualParamChanged )
+				if ( eventArgs.Reason == DialogChangeReason.DataTransfer )
 				{
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject(previewObj.GetVisualizationObject());

@@ -164,12 +164,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       switch (eventArgs.EventArgs.Reason)
       {
         // Material-only changes refresh the visualization without rebuilding geometry.
-        case DialogChangeReason.MaterialChanged:
+        case DialogChangeReason.ApplyMaterialDeltas:
           {
             UpdateVisualizationObject();
             break;
           }
-        case DialogChangeReason.ApplyData:
+        case DialogChangeReason.ApplyProperties:
           ConstructSolidGeometry();
           visualizationObject = CreateVisualizationObject();
           break;

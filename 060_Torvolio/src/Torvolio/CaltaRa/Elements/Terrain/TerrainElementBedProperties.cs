@@ -386,7 +386,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
                 // The scene is redrawn only for data changes; other reasons update the preview
                 // element without refreshing the window.
-                if (eventArgs.Reason == DialogChangeReason.VisualParamChanged)
+                if (eventArgs.Reason == DialogChangeReason.Data)
                 {
                     preview.Scene.ClearScene();
                     preview.Scene.AddObject(previewObject.GetVisualizationObject());

@@ -120,12 +120,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.LineVisibility:
                     UpdateVisualizationObject();
                     break;
                 // For dialog data changes the outline is rebuilt but not transformed, unlike the
                 // branch for null event data.
-                case DialogChangeReason.ApplyData:
+                case DialogChangeReason.Data:
                     {
                         ConstructSolidGeometry();
                         visualizationObject = CreateVisualizationObject();

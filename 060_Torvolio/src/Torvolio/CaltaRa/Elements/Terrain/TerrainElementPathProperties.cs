@@ -357,7 +357,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 				{
 					((TerrainElementPath)previewObject).ApplyDataToObject(this, eventArgs);
 				}
-				if(eventArgs.Reason == DialogChangeReason.VisualParamChanged)
+				if(eventArgs.Reason == DialogChangeReason.XYPositionFinished)
 				{
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject(((TerrainElementPath)previewObject).GetVisualizationObject());

@@ -348,7 +348,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 					((BaseObject)previewObject).ApplyDataToObject(this, eventArgs);
 				}
 
-				if (eventArgs.Reason == DialogChangeReason.VisualParamChanged) {
+				if (eventArgs.Reason == DialogChangeReason.ValueApplied) {
 					preview.Scene.ClearScene();
 					preview.Scene.AddObject(previewObject.GetVisualizationObject());
 					preview.ShowAll();

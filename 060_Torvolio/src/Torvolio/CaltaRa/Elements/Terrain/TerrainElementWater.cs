@@ -156,11 +156,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 				this.visualizationObject = CreateVisualizationObject();
 				return;
 			}
-			else if (eventArgs.EventArgs.Reason == DialogChangeReason.VisualParamChanged) {
+			else if (eventArgs.EventArgs.Reason == DialogChangeReason.ValueChanged) {
 				this.UpdateVisualizationObject();
 				return;
 			}
-			else if (eventArgs.EventArgs.Reason == DialogChangeReason.ApplyData) {
+			else if (eventArgs.EventArgs.Reason == DialogChangeReason.ValueApplied) {
 				ConstructSolidGeometry();
 				this.visualizationObject = CreateVisualizationObject();
 			}

@@ -345,7 +345,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 				// Other change reasons only push data into the preview element without rebuilding
 				// the scene.
-				if( eventArgs.Reason == DialogChangeReason.VisualParamChanged)
+				if( eventArgs.Reason == DialogChangeReason.DataApplied)
 				{
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject( previewObj.GetVisualizationObject());

@@ -143,15 +143,15 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 			switch( eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.FinishingDialog:
+				case DialogChangeReason.CancelDialog:
 					break;
 
 				// Temporary edits refresh only the visualization, not the vertex grid.
-				case DialogChangeReason.VisualParamChanged:
+				case DialogChangeReason.TempDataApplied:
 					UpdateVisualizationObject();
 					break;
 
-				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.DataApplied:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;

@@ -287,7 +287,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 				} else {
 					previewObject.ApplyDataToObject(this, eventArgs);
 				}
-				if (eventArgs.Reason == DialogChangeReason.VisualParamChanged) {
+				if (eventArgs.Reason == DialogChangeReason.OK) {
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject(previewObject.GetVisualizationObject());
 					preview3D.ShowAll();

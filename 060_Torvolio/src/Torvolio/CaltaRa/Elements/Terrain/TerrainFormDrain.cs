@@ -148,11 +148,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			}
 
 			switch (eventArgs.EventArgs.Reason) {
-				case DialogChangeReason.VisualParamChanged: {
+				case DialogChangeReason.Preview: {
 						UpdateVisualizationObject();
 						break;
 					}
-				case DialogChangeReason.ApplyData: {
+				case DialogChangeReason.OK: {
 						ConstructSolidGeometry();
 						visualizationObject = CreateVisualizationObject();
 						break;

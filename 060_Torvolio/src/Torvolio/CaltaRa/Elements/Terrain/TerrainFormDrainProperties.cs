@@ -348,7 +348,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 				// Data is applied to the preview object on every change, but the scene is redrawn
 				// only when page data changed.
-				if(eventArgs.Reason!=DialogChangeReason.VisualParamChanged) return;
+				if(eventArgs.Reason!=DialogChangeReason.PageDataChanged) return;
 
 				this.previewWindow3dAECObject.Scene.ClearScene();
 				this.previewWindow3dAECObject.Scene.AddObject(

@@ -119,14 +119,14 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
       switch(eventArgs.EventArgs.Reason)
       {
-        case DialogChangeReason.ApplyData:
+        case DialogChangeReason.PROPERTY_CHANGED:
         {
           this.ConstructSolidGeometry();
           this.visualizationObject = this.CreateVisualizationObject();
           break;
         }
 
-        case DialogChangeReason.VisualParamChanged:
+        case DialogChangeReason.VALIDATE:
         {
           this.UpdateVisualizationObject();
           break;

@@ -303,7 +303,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				}
 				// Plain value changes update the existing object only; the scene is rebuilt just
 				// on commit.
-				if (eventArgs.Reason == DialogChangeReason.VisualParamChanged)
+				if (eventArgs.Reason == DialogChangeReason.Commit)
 				{
 					preview3D.Scene.ClearScene();
 					preview3D.Scene.AddObject(previewObject.GetVisualizationObject());

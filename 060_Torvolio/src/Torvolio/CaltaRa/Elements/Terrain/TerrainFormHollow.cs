@@ -157,11 +157,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.Commit:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
-				case DialogChangeReason.VisualParamChanged:
+				case DialogChangeReason.ValueChanged:
 					UpdateVisualizationObject();
 					break;
 			}

@@ -295,7 +295,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
       // The scene is rebuilt only for value changes. Other reasons update the object's data but
       // leave the scene as it is.
-      if (eventArgs.Reason == DialogChangeReason.VisualParamChanged)
+      if (eventArgs.Reason == DialogChangeReason.ValueChange)
       {
         preview3D.Scene.ClearScene();
         preview3D.Scene.AddObject(previewObject.GetVisualizationObject());

@@ -122,12 +122,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       {
         switch (eventArgs.EventArgs.Reason)
         {
-          case DialogChangeReason.ApplyData:
+          case DialogChangeReason.ValueChange:
             ConstructSolidGeometry();
             this.visualizationObject = this.CreateVisualizationObject();
             break;
 
-          case DialogChangeReason.VisualParamChanged:
+          case DialogChangeReason.Refresh:
             this.UpdateVisualizationObject();
             break;
         }

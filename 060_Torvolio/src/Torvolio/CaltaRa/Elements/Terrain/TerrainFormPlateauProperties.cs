@@ -293,7 +293,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                     previewObject.ApplyDataToObject(this, eventArgs);
                 // The scene is rebuilt only for value changes; other reasons only update the
                 // preview object's data.
-                if (eventArgs.Reason == DialogChangeReason.VisualParamChanged)
+                if (eventArgs.Reason == DialogChangeReason.DataValueChanged)
                 {
                     preview3D.Scene.ClearScene();
                     preview3D.Scene.AddObject(previewObject.GetVisualizationObject());

@@ -148,11 +148,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             {
                 // A state change only refreshes the existing visualization and leaves the height
                 // grid untouched.
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.StateChanged:
                     this.UpdateVisualizationObject();
                     return;
 
-                case DialogChangeReason.ApplyData:
+                case DialogChangeReason.DataValueChanged:
                     ConstructSolidGeometry();
                     this.visualizationObject = this.CreateVisualizationObject();
                     break;

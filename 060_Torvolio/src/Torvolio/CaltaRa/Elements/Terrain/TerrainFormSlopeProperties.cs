@@ -258,7 +258,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			else
 				slope.ApplyDataToObject( this, eventArgs );
 
-			if( eventArgs.Reason == DialogChangeReason.VisualParamChanged )
+			if( eventArgs.Reason == DialogChangeReason.ValueChanged )
 			{
 				preview.Scene.ClearScene();
 				preview.Scene.AddObject( slope.GetVisualizationObject() );
