@@ -172,8 +172,8 @@ namespace Torvolio.CyCore
 		public override IList PreparePageDialog(CyDialogPageArgs args)
 			{
 			args.PageDialog.Text = ResourceHelper.GetString("Shell.Name");
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.AlwaysIgnore;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.AlwaysIgnore;
 			return base.PreparePageDialog(args);
 			}
 

@@ -635,7 +635,7 @@ namespace Torvolio.CyCore.Graphics3D
             }
             ( (System.Windows.Forms.Control)args.PageDialog ).Text = Props.ObjectName;
             IList list = AddDialogPages( args );
-            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.AllSheets;
             return list;
         }
 

@@ -293,8 +293,8 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 			IList pages = AddDialogPages(args);
 			
 			// Applying data or defaults on one page applies all pages.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.AllPages;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.DataEventAppliesAll;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.DataEventAppliesAll;
 
 			return pages;
 		}

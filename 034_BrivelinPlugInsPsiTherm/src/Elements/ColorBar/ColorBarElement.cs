@@ -432,7 +432,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 
             args.PageDialog.Text = ResourceHelper.GetString(A.ZT.L(4143));
 			System.Collections.IList result = this.AddDialogPages( args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataParent;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.SendAllEventsToParent;
 			return result;
 		}
 

@@ -58,7 +58,7 @@ namespace Torvolio.DalbeNia
                     CustomizedDialogTitle = ResourceHelper.GetString("strNewBuilding")
                 };
                 (dialog).DataEventHandling = PageEventHandlingType.AllPages;
-                (dialog).DefaultsEventHandling = PageEventHandlingType.EachDataObjectOnce;
+                (dialog).DefaultsEventHandling = PageEventHandlingType.Shared;
                 // Nothing is inserted into the document unless the dialog returns OK. A cancelled
                 // dialog leaves the new building unused.
                 if ((dialog).ShowDialog((tree), (IList)propertiesList) == DialogResult.OK)
@@ -233,7 +233,7 @@ namespace Torvolio.DalbeNia
                     listDialog.CustomizedDialogTitle = ResourceHelper.GetString("strNewStoryBelow");
                 }
                 (listDialog).DataEventHandling = PageEventHandlingType.AllPages;
-                (listDialog).DefaultsEventHandling = PageEventHandlingType.EachDataObjectOnce;
+                (listDialog).DefaultsEventHandling = PageEventHandlingType.Shared;
                 if ((listDialog).ShowDialog((tree), (IList)propertiesList) == DialogResult.OK)
                 {
                     // Refreshes are suspended while the story is added. Afterwards the values

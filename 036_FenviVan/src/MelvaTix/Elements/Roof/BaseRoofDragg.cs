@@ -124,9 +124,9 @@ namespace FenviVan.MelvaTix.Elements.Roof {
       public override IList PreparePageDialog(CyDialogPageArgs args) {
          args.PageDialog.Text = ResourceHelper.GetString("strRoofDragg");
          IList la = this.AddDialogPages(args);
-         args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-         args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-         args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+         args.PageDialog.DataEventHandling = PageEventHandlingType.None;
+         args.PageDialog.DefaultsEventHandling = PageEventHandlingType.None;
+         args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
          return la;
       }
 

@@ -707,9 +707,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				}
 				args.PageDialog.Text = ResourceHelper.GetString("strRoofSurface");
 				IList result = AddDialogPages(args);
-				args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+				args.PageDialog.DataEventHandling = PageEventHandlingType.FromPrepare;
+				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Timer;
+				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FromData;
 				return result;
 			}
 			catch (Exception ex)

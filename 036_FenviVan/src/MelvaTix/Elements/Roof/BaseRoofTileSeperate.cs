@@ -91,9 +91,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             // All three handlers are switched off so that dialog edits only reach the object when
             // the dialog is confirmed.
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.None;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.None;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
 
             return pages;
         }

@@ -96,9 +96,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			// events itself.
 			IList arl = this.AddDialogPages(args);
 
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Override;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Override;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Override;
 
 			return (arl);
 		}

@@ -234,9 +234,9 @@ namespace Torvolio.CaltaRa.Elements
             IList dialogPages = AddDialogPages (args);
             // Data changes are only passed on when applied, which is why OnAppliedData handles the
             // rebuild.
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.ViaApply;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.TewakeGeometry;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.PassThroughOnly;
 
             return (dialogPages);
         }

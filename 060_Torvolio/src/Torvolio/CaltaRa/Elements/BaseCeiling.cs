@@ -519,7 +519,7 @@ namespace Torvolio.CaltaRa.Elements
 
             IList pagesArr = AddDialogPages(args);
 
-            args.PageDialog.DataEventHandling = PageEventHandlingType.SelectedPageDataObject | PageEventHandlingType.AllPages;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.PageDialog | PageEventHandlingType.DataEventHandlers;
 
             return pagesArr;
         }

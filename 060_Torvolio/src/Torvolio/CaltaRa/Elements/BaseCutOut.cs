@@ -233,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements
 			IList objectProps = AddDialogPages(args);
 
 			// Changes in the dialog show in the drawing before they are applied.
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.EnablePreview;
 
 			return objectProps;
 		}

@@ -428,7 +428,7 @@ namespace Torvolio.CaltaRa.Elements
 
             // disable dragging of the dialog page -> once set, this stays forever for the dialog page instance,
             // which has been initialized through the called method AddDialogPages().
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.PreventDefault;
 
             return retList;
         } // PreparePageDialog

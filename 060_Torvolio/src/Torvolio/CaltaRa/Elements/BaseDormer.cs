@@ -645,9 +645,9 @@ namespace Torvolio.CaltaRa.Elements
 			RoofsectionsSetParent();
 
 			// data don't need analysis
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.None;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.None;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
 			
 			return result;
 		}

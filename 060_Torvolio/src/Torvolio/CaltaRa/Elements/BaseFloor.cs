@@ -482,7 +482,7 @@ namespace Torvolio.CaltaRa.Elements
 			// with OK.
 			args.PageDialog.DataEventHandling =
 				args.PageDialog.DefaultsEventHandling =
-				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+				args.PageDialog.PreviewEventHandling = PageEventHandlingType.OnlyOnOk;
 			return pageData;
 		}
 

@@ -354,7 +354,7 @@ namespace Torvolio.CaltaRa.Elements
 			IList targetObjectPropPages = this.AddDialogPages(args);
 			// The dialog previews on every property change. This works together with the shared
 			// preview properties set up in the constructor.
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.OnPropertyChanged;
 			return targetObjectPropPages;
 		}
 		#endregion

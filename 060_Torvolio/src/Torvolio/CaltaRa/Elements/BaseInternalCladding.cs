@@ -267,9 +267,9 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			IList list = AddDialogPages(args);
 			// Custom handling lets OnAppliedData receive data, defaults and preview events itself.
-			args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
+			args.PageDialog.DefaultsEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
+			args.PageDialog.PreviewEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
 			return list;
 		}
 

@@ -239,9 +239,9 @@ namespace Torvolio.CaltaRa.Elements
 			// Setting eventhandling
 			if (args.PageDialog != null)
 			{
-				args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-				args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+				args.PageDialog.DataEventHandling = PageEventHandlingType.InstantEvents;
+				args.PageDialog.DefaultsEventHandling = PageEventHandlingType.InstantEvents;
+				args.PageDialog.PreviewEventHandling = PageEventHandlingType.InstantEvents;
 			}
 			return pages;
 		}

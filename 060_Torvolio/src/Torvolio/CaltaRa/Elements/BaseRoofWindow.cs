@@ -315,7 +315,7 @@ namespace Torvolio.CaltaRa.Elements
 				return null;
 
 			IList objects = this.AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.ConstructAndTransform;
 
 			return objects;
 		}

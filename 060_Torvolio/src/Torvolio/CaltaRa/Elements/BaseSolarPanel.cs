@@ -441,7 +441,7 @@ namespace Torvolio.CaltaRa.Elements
             IList editElements = AddDialogPages(args);
             // Preview events are switched off while the dialog is open, so edits are applied only
             // through OnAppliedData.
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.Off;
 
             return editElements;
         }

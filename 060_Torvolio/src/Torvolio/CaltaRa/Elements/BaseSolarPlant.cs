@@ -478,7 +478,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			if (args == null) return null;
 			IList pageList = AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.IgnoreEvents;
 			return pageList;
 		}
 

@@ -442,7 +442,7 @@ namespace Torvolio.CaltaRa.Elements
             IList pageList = this.AddDialogPages(args);
             // Preview events are switched off, so dialog edits reach the element only through
             // OnAppliedData.
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
             return pageList;
         }
 

@@ -399,7 +399,7 @@ namespace Torvolio.CaltaRa.Elements {
 				return null;
 			}
 			IList pagelinks = this.AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.AllPages;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.NotifyAll;
 			return pagelinks;
 		}
 

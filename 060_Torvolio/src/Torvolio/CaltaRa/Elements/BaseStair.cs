@@ -444,11 +444,11 @@ namespace Torvolio.CaltaRa.Elements
             args.PageDialog.Text = ResourceHelper.GetString("strStair");
             IList result = this.AddDialogPages(args);
             args.PageDialog.DataEventHandling = 
-                PageEventHandlingType.FirstPageDataObject;
+                PageEventHandlingType.NotHandledByAplication;
             args.PageDialog.DefaultsEventHandling = 
-                PageEventHandlingType.FirstPageDataObject;
+                PageEventHandlingType.NotHandledByAplication;
             args.PageDialog.PreviewEventHandling = 
-                PageEventHandlingType.FirstPageDataObject;
+                PageEventHandlingType.NotHandledByAplication;
             return result;
         }
 

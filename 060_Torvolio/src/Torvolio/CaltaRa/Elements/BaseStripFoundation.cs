@@ -134,9 +134,9 @@ namespace Torvolio.CaltaRa.Elements
 
 			// Applying the dialog creates new data objects, while defaults reuse the existing ones
 			// and no preview is given.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.CreateNew;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.UseExisting;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
 
 			return result;
 		}

@@ -366,7 +366,7 @@ namespace Torvolio.CaltaRa.Elements {
             IList erg = this.AddDialogPages(args);
 
             // Needed for wall intersection works! Leave it!
-            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.FullNotify;
             return erg;
         }
 

@@ -394,7 +394,7 @@ namespace Torvolio.CaltaRa.Elements
             }
             args.PageDialog.Text = ResourceHelper.GetString("strBaseSurfaceTitle");
             IList list = this.AddDialogPages(args);
-            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages | PageEventHandlingType.AllPages;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.UpdateEveryValueChange | PageEventHandlingType.ApplyOnForceCloseWindow;
             return list;
         }
 

@@ -456,8 +456,8 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
         args.PageDialog.Text = ResourceHelper.GetString("strWall");
         IList dialogData = AddDialogPages(args);
         args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
-        args.PageDialog.DefaultsEventHandling = PageEventHandlingType.SelectedPageDataObject;
-        args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+        args.PageDialog.DefaultsEventHandling = PageEventHandlingType.CurrentPage;
+        args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
         return dialogData;
     }
 

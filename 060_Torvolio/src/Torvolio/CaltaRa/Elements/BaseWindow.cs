@@ -358,7 +358,7 @@ namespace Torvolio.CaltaRa.Elements
 
             // The window handles preview updates itself, and the dialog does not touch the
             // preview.
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.NoTouch;
 
             return retVal;
         }

@@ -273,7 +273,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (args == null)
 				return null;
 			IList pages = this.AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;		
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Ignore;		
 			return pages;
 		}
 		#endregion

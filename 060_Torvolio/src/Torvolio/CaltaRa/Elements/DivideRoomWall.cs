@@ -403,9 +403,9 @@ namespace Torvolio.CaltaRa.Elements
 
 			IList pageGroupNames = AddDialogPages( args );
 
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.DefaultsAndPreview;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Data;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
 
 			return pageGroupNames;
 		}

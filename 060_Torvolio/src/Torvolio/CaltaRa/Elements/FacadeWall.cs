@@ -134,9 +134,9 @@ namespace Torvolio.CaltaRa.Elements
 
             IList stripDialog = this.AddDialogPages(args);
 
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject | PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.OnDeactivation;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FinalizeForAccept | PageEventHandlingType.OnActivation;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
 
             return stripDialog;
         }

@@ -398,7 +398,7 @@ namespace Torvolio.CaltaRa.Materials
 			args.PageDialog.Text = ResourceHelper.GetString("strAECMaterialDialogTitle");
 			args.PageDialog.DataEventHandling = PageEventHandlingType.SelectedPageDataObject;
 			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.SelectedPageDataObject;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Dialog;
 
 			return base.PreparePageDialog(args);
 		}

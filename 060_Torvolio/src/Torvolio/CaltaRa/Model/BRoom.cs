@@ -485,9 +485,9 @@ namespace Torvolio.CaltaRa.Model
 			args.PageDialog.Text = Props.ObjectName;
 			IList result = AddDialogPages (args);
 
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Validate;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Validate;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.Validate;
 
 			return result;
 		}

@@ -1007,8 +1007,8 @@ namespace Torvolio.CaltaRa.Model
 			}
 			IList pages = this.AddDialogPages(args);
 			// The dialog's data and defaults are handled by this class.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Custom;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.Custom;
 			return pages;
 		}
 

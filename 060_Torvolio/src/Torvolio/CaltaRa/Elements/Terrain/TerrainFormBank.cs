@@ -184,7 +184,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			args.PageDialog.Text = ResourceHelper.GetString( "strTerrainDlgTitle");
 
 			System.Collections.IList pages = AddDialogPages( args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Exclusive;
 
 			return( pages);
 		}

@@ -193,7 +193,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			IList list = this.AddDialogPages(args);
 
 			// In this page dialog page the default enter / cancel action must be disabled.
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.On;
 
 			return list;
 		}

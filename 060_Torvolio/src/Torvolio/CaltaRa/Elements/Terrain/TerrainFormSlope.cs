@@ -187,7 +187,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 return null;
             args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
             IList pages = AddDialogPages(args);
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.Custom;
             return pages;
         }
 

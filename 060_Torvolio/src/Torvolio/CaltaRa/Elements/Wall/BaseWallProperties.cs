@@ -500,9 +500,9 @@ namespace Torvolio.CaltaRa.Elements.Wall
     {
       AddDialogPagesEventArgs arg = new AddDialogPagesEventArgs(args);
 
-      args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
-      args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-      args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+      args.PageDialog.DataEventHandling = PageEventHandlingType.SubscribeAll;
+      args.PageDialog.DefaultsEventHandling = PageEventHandlingType.SubscribeExcept3D;
+      args.PageDialog.PreviewEventHandling = PageEventHandlingType.InitializeObject;
 
       FireAddingDialogPages(arg);
 
