@@ -24,7 +24,7 @@ namespace Torvolio.CyCatalog
 		{
 		}
 
-		public ChunkEditDialog(string path) : base(DialogCreateFlags.None)
+		public ChunkEditDialog(string path) : base(DialogCreateFlags.AppFlags)
 		{
 			InitializeComponent();
 

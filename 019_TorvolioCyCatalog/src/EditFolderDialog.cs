@@ -34,7 +34,7 @@ namespace Torvolio.CyCatalog
 
 
     public EditFolderDialog() :
-      base(DialogCreateFlags.None)
+      base(DialogCreateFlags.NoContextHelpButton)
     {
       InitializeComponent();
     }

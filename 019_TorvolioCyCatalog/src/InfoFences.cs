@@ -68,7 +68,7 @@ namespace Torvolio.CyCatalog
       private TreeNode treeNode;
 
       public InfoFences() :
-         base(CyGUI.Base.DialogCreateFlags.None)
+         base(CyGUI.Base.DialogCreateFlags.Default)
       {
          InitializeComponent();
          Icon = VersionResources.AppIcon;
@@ -78,7 +78,7 @@ namespace Torvolio.CyCatalog
 
       public InfoFences(string fileName, string internalName,
          TreeNode treeNode = null) :
-         base(CyGUI.Base.DialogCreateFlags.None)
+         base(CyGUI.Base.DialogCreateFlags.Default)
       {
          InitializeComponent();
 
@@ -93,7 +93,7 @@ namespace Torvolio.CyCatalog
 
       public InfoFences(string fileName, string internalName,
          List<CatalogListViewItem> itemCollection = null) :
-         base(CyGUI.Base.DialogCreateFlags.None)
+         base(CyGUI.Base.DialogCreateFlags.Default)
       {
          InitializeComponent();
 

@@ -217,7 +217,7 @@ namespace Torvolio.CyCatalog
 
         private void OnViewClick(object sender, System.EventArgs e)
         {
-            CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.None);
+            CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.MaximizeButton);
             // Changes are applied to the preview only on OK.
             if (System.Windows.Forms.DialogResult.OK == cyListDialog.ShowDialog(this, this.visuSettings))
             {

@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         {
           Form parent = this.CurrentViewMap.View as Form;
 
-          CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.None);
+          CyTreeDialog dialog = new CyTreeDialog(DialogCreateFlags.Standard);
 
           if (DialogResult.OK == dialog.ShowDialog(parent, obj))
           {

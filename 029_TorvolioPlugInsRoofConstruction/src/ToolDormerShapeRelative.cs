@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 Torvolio.CaltaRa.Elements.BaseDormer baseDormer = NewDormer(vector, mCurrentSection, basePropertiesCollList, cursorring: false);
                 if (baseDormer != null)
                 {
-                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.None | DialogCreateFlags.None);
+                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.Modal | DialogCreateFlags.ShowTree);
                     if (curDlg.ShowDialog(base.CurrentViewMap.View as Form, baseDormer) == DialogResult.OK)
                     {
                         bool viewMansDisabled = document.DisableAllViewMans(Torvolio.CyCore.ViewMan.DefaultViewManUpdateFlags);

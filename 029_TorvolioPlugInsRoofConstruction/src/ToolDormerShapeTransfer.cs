@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                     // This runs before the dialog so that the user sees and confirms heights that
                     // already match the source dormer.
                     AdjustSectionHeights(baseDormer);
-                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.None | DialogCreateFlags.None);
+                    CyTreeDialog curDlg = new CyTreeDialog(DialogCreateFlags.Modal | DialogCreateFlags.ShowTree);
                     if (curDlg.ShowDialog(base.CurrentViewMap.View as Form, baseDormer) == DialogResult.OK)
                     {
                         // View updates and clipping are paused while the roof is changed, and the

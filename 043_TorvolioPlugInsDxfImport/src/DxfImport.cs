@@ -263,7 +263,7 @@ namespace Torvolio.PlugIns.DxfImport
                 return;
             // The user places the symbol interactively; Push hands the tool to the document's tool
             // stack.
-            Tool tool = new ToolPlaceSymbol(symbol, document, foil, symbol.GetTypeName(TypeNameCase.Singular), Tool.ExclusiveMode.Exclusive);
+            Tool tool = new ToolPlaceSymbol(symbol, document, foil, symbol.GetTypeName(TypeNameCase.FirstUpper), Tool.ExclusiveMode.Exclusive);
             document.ToolStack.Push(tool, true);
         }
     }

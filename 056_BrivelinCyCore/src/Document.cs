@@ -161,7 +161,7 @@ namespace Torvolio.CyCore
 			{
 			switch (nameCase)
 				{
-				case TypeNameCase.Singular:
+				case TypeNameCase.LowerCase:
 					return ResourceHelper.GetString("Document.LowerCase.Name");
 
 				default:
@@ -2262,7 +2262,7 @@ namespace Torvolio.CyCore
 				BaseObject baseObject = objectsToDelete[0] as BaseObject;
 				if (baseObject != null)
 				{
-				undoText = baseObject.GetTypeName(TypeNameCase.Singular);
+				undoText = baseObject.GetTypeName(TypeNameCase.LowerCase);
 				}
 			}
 
@@ -2300,7 +2300,7 @@ namespace Torvolio.CyCore
 						BaseObject baseObject = eventArgs.ResultList2[0] as BaseObject;
 						if (baseObject != null)
 							{
-							undoText = baseObject.GetTypeName(TypeNameCase.Singular);
+							undoText = baseObject.GetTypeName(TypeNameCase.LowerCase);
 							}
 						}
 					else
@@ -2641,7 +2641,7 @@ namespace Torvolio.CyCore
 			{
 			if (undoText == null || undoText.Length == 0)
 				{
-				undoText = baseObject.GetTypeName(TypeNameCase.Singular);
+				undoText = baseObject.GetTypeName(TypeNameCase.LowerCase);
 				}
 
 			bool newlyOpenedEntry = this.docUndoManager.OpenEntry(UndoManager.UndoType.Inserted, undoText);
@@ -4209,7 +4209,7 @@ namespace Torvolio.CyCore
 
 				if (createUndoEntry)
 					{
-					string undoText = theObject.GetTypeName(TypeNameCase.Singular);
+					string undoText = theObject.GetTypeName(TypeNameCase.LowerCase);
 					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.MaterialDropped, undoText, undoData);
 					bool added = this.DocUndoManager.AddElement(theObject);
 					}
@@ -4332,7 +4332,7 @@ namespace Torvolio.CyCore
 
 				if (createUndoEntry)
 					{
-					string undoText = theObject.GetTypeName(TypeNameCase.Singular);
+					string undoText = theObject.GetTypeName(TypeNameCase.LowerCase);
 					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.TextureDropped, undoText, undoData);
 					bool added = this.DocUndoManager.AddElement(theObject);
 					}
@@ -4655,7 +4655,7 @@ namespace Torvolio.CyCore
 					{
 					if (objects.Count == 1)
 					{
-					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, ((BaseObject)objects[0]).GetTypeName(TypeNameCase.Singular));
+					bool newlyOpenedEntry = this.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, ((BaseObject)objects[0]).GetTypeName(TypeNameCase.LowerCase));
 					}
 					else
 					{

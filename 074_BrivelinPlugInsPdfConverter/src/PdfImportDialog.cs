@@ -33,7 +33,7 @@ namespace Brivelin.PlugIns.PdfConverter
 
     #region Construction
     
-    public PdfImportDialog() : base(DialogCreateFlags.SizableArrow)
+    public PdfImportDialog() : base(DialogCreateFlags.SizeableWithSizeGrip)
     {
       InitializeComponent();
     }

@@ -17,7 +17,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         /// typing and again once the value is done.
         /// </summary>
         public WallDistanceDialog()
-          : base(DialogCreateFlags.None)
+          : base(DialogCreateFlags.dcfSimple)
         {
             this.InitializeComponent();
             this.initiallyFocusedControl = (Control)this.edtDistance;

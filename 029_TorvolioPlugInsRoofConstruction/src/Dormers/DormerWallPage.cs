@@ -213,8 +213,8 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 				}
 				// The dialog is modeless, so ShowDialog opens it over the collection and the page
 				// stays usable.
-				CyListDialog ptrDlg = new CyListDialog(DialogCreateFlags.None | DialogCreateFlags.None |
-					DialogCreateFlags.None | DialogCreateFlags.None | DialogCreateFlags.None);
+				CyListDialog ptrDlg = new CyListDialog(DialogCreateFlags.CreateListFromList | DialogCreateFlags.CreateForm_Modeless |
+					DialogCreateFlags.SourceStyleBrowse | DialogCreateFlags.ImageStyleNormal | DialogCreateFlags.PlacementOnCloseWithSwitch);
 				ptrDlg.ShowDialog(this, coll);
 			}
 		}

@@ -266,15 +266,15 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             // base name.
             switch (nameCase)
             {
-            case TypeNameCase.Singular:
+            case TypeNameCase.Single:
             {
                 return ResourceHelper.GetString("printbox_s");
             }
-            case TypeNameCase.Plural:
+            case TypeNameCase.CollPresentation:
             {
                 return ResourceHelper.GetString("printbox_s");
             }
-            case TypeNameCase.Genitive:
+            case TypeNameCase.Context:
             {
                 return ResourceHelper.GetString("printbox");
             }

@@ -248,18 +248,18 @@ namespace Torvolio.CyCore.Graphics2D
 			{			
 				switch (nameCase)
 				{
-					case TypeNameCase.Plural:   	return ResourceHelper.GetString(A.PP.L(70954));
-					case TypeNameCase.Singular: 	return ResourceHelper.GetString(A.PP.L(70954));
-					case TypeNameCase.Technical:	return ResourceHelper.GetString(A.PP.L(70954));
+					case TypeNameCase.plural:   	return ResourceHelper.GetString(A.PP.L(70954));
+					case TypeNameCase.singular: 	return ResourceHelper.GetString(A.PP.L(70954));
+					case TypeNameCase.technical:	return ResourceHelper.GetString(A.PP.L(70954));
 					default: 						return base.GetTypeName(nameCase);
 				}
 			}
 			
 			switch (nameCase)
 			{
-				case TypeNameCase.Plural:   	return ResourceHelper.GetString(A.PP.L(71782));
-				case TypeNameCase.Singular: 	return ResourceHelper.GetString(A.PP.L(1686));
-				case TypeNameCase.Technical:	return ResourceHelper.GetString(A.PP.L(71716));
+				case TypeNameCase.plural:   	return ResourceHelper.GetString(A.PP.L(71782));
+				case TypeNameCase.singular: 	return ResourceHelper.GetString(A.PP.L(1686));
+				case TypeNameCase.technical:	return ResourceHelper.GetString(A.PP.L(71716));
 				default: 						return base.GetTypeName(nameCase);
 			}
 		}

@@ -180,9 +180,9 @@ namespace Torvolio.CyCore.Graphics2D
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Plural:   	return ResourceHelper.GetString(A.PP.L(73308));
-				case TypeNameCase.Singular: 	return ResourceHelper.GetString(A.PP.L(1713));
-				case TypeNameCase.Technical:	return ResourceHelper.GetString(A.PP.L(73265));
+				case TypeNameCase.plural:   	return ResourceHelper.GetString(A.PP.L(73308));
+				case TypeNameCase.singular: 	return ResourceHelper.GetString(A.PP.L(1713));
+				case TypeNameCase.technical:	return ResourceHelper.GetString(A.PP.L(73265));
 				default: 						return base.GetTypeName(nameCase);
 			}
 		}

@@ -45,7 +45,7 @@ namespace Torvolio.CyCore.Licensing
         /// <summary>
         /// Initializes a new instance of the <see cref="LicenseExpiredDialog" /> class.
         /// </summary>
-        public LicenseExpiredDialog() : base(DialogCreateFlags.None)
+        public LicenseExpiredDialog() : base(DialogCreateFlags.OpenBrowserWithLink)
         {
             InitializeComponent();
 

@@ -24,7 +24,7 @@ namespace Torvolio.CyCore.Licensing {
 		/// Custom Constructor.
 		/// </summary>
 		public LicensingDialog()
-		: base(DialogCreateFlags.None) {
+		: base(DialogCreateFlags.Licensing) {
 			InitializeComponent();
 
 			if(Torvolio.PrilaZo.Win32.SevLockApi.WithLicenceVELVATIX)

@@ -49,7 +49,7 @@ namespace Torvolio.CyCore.Licensing
         /// Initializes a new instance of the <see cref="TrialLicenseDialog" /> class.
         /// </summary>
         public TrialLicenseDialog()
-            : base(DialogCreateFlags.None)
+            : base(DialogCreateFlags.OpenBrowserWithLink)
         {
             InitializeComponent();
 

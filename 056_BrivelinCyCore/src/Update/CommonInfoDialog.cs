@@ -80,7 +80,7 @@ namespace Torvolio.CyCore.Update
 		}
 
 		public CommonInfoDialog(DialogScenario dialogScenario)
-			: base(DialogCreateFlags.None)
+			: base(DialogCreateFlags.HidePlaces)
 		{
 			pendingToolTipRequests = new List<CommonInfoListBoxItem>();
 			InitializeComponent();

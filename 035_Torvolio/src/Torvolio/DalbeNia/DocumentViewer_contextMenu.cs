@@ -53,7 +53,7 @@ namespace Torvolio.DalbeNia
                 (building.Props).Parent = (object) document;
                 (building.Props).ObjectName = buildingName;
                 propertiesList.Add((building.Props));
-                global::Torvolio.CyGUI.Base.CyListDialog dialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.DefaultButton| DialogCreateFlags.Preview3DButton)
+                global::Torvolio.CyGUI.Base.CyListDialog dialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.ResetToDefaults| DialogCreateFlags.Preview)
                 {
                     CustomizedDialogTitle = ResourceHelper.GetString("strNewBuilding")
                 };
@@ -223,7 +223,7 @@ namespace Torvolio.DalbeNia
                 // Keeps the transfer page in step with the level computed above.
                 transferProps.StoryProps.Level = storyProps.Level;
                 propertiesList.Add((transferProps));
-                global::Torvolio.CyGUI.Base.CyListDialog listDialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.DefaultButton| DialogCreateFlags.Preview3DButton);
+                global::Torvolio.CyGUI.Base.CyListDialog listDialog = new global::Torvolio.CyGUI.Base.CyListDialog(DialogCreateFlags.ResetToDefaults| DialogCreateFlags.Preview);
                 if (above)
                 {
                     listDialog.CustomizedDialogTitle = ResourceHelper.GetString("strNewStoryAbove");

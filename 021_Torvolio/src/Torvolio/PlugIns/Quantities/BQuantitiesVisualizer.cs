@@ -532,7 +532,7 @@ namespace Torvolio.PlugIns.Quantities
     {
       switch (nameCase)
       {
-        case TypeNameCase.Singular:
+        case TypeNameCase.ToLower:
           return ResourceHelper.GetString("strVisualizerUndoText");
 
         default:

@@ -618,7 +618,7 @@ namespace Torvolio.PlugIns.Diagnostics
                             BChildText txt = (BChildText) o;
                             if (
                                 MessageBox.Show(string.Format(ResourceHelper.GetString("strTextDelete"),
-                                                              txt.GetTypeName(TypeNameCase.Singular), txt.TextProps.Text, Environment.NewLine),
+                                                              txt.GetTypeName(TypeNameCase.AsIs), txt.TextProps.Text, Environment.NewLine),
                                                 ResourceHelper.GetString("msgAttention"), MessageBoxButtons.YesNo,
                                                 MessageBoxIcon.Question) == DialogResult.Yes)
                             {

@@ -248,7 +248,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             switch (nameCase)
             {
                 default:
-                case TypeNameCase.Technical:
+                case TypeNameCase.PreserveName:
                     return ResourceHelper.GetString("strSeperate");
 
                 case TypeNameCase.Plural:

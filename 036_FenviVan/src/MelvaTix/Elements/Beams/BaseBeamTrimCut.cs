@@ -66,7 +66,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
           return ResourceHelper.GetString("strTrimCut");
         case TypeNameCase.Plural:
           return ResourceHelper.GetString("strTrimCut");
-        case TypeNameCase.LongTypeName:
+        case TypeNameCase.SingularCapitalized:
           return ResourceHelper.GetString("strTrimCut");
         default:
           return ResourceHelper.GetString("strTrimCut");

@@ -109,7 +109,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             switch (nameCase)
             {
                 default:
-                case TypeNameCase.Technical:
+                case TypeNameCase.PreserveName:
                     return ResourceHelper.GetString("strBeamTiePiece");
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strBeamTiePieces");

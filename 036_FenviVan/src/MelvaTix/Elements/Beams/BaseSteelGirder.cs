@@ -432,9 +432,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 case TypeNameCase.Singular:
                     // Only the plural case uses the plural key.
                     return ResourceHelper.GetString("strSteelGirder");
-                case TypeNameCase.Plural:
+                case TypeNameCase.SingularCapitalized:
                     return ResourceHelper.GetString("strSteelGirders");
-                case TypeNameCase.Genitive:
+                case TypeNameCase.PluralCapitalized:
                     return ResourceHelper.GetString("strSteelGirder");
                 default:
                     return ResourceHelper.GetString("strSteelGirder");

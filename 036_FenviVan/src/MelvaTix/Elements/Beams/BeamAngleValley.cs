@@ -181,16 +181,16 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
       switch (nameCase)
       {
-        case TypeNameCase.Singular:
+        case TypeNameCase.Full:
           {
             return singular;
           }
         // Short returns the plural name.
-        case TypeNameCase.Plural:
+        case TypeNameCase.Short:
           {
             return plural;
           }
-        case TypeNameCase.ShortTypeName:
+        case TypeNameCase.ExShort:
           {
             return shorter;
           }

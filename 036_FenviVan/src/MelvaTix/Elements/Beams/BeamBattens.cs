@@ -70,7 +70,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
               return ResourceHelper.GetString("strBeamBatten");
           case TypeNameCase.Plural:
               return ResourceHelper.GetString("strBeamBattens");
-          case TypeNameCase.LongTypeName:
+          case TypeNameCase.SingularCapitalized:
               return ResourceHelper.GetString("strBeamBatten");
           default:
               return ResourceHelper.GetString("strBeamBatten");

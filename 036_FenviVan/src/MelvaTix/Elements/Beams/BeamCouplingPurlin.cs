@@ -121,11 +121,11 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch (nameCase)
             {
-                case TypeNameCase.Singular:
+                case TypeNameCase.up:
                     return ResourceHelper.GetString("strBeamCouplingPurlin");
-                case TypeNameCase.Plural:
+                case TypeNameCase.up_m:
                     return ResourceHelper.GetString("strBeamCouplingPurlins");
-                case TypeNameCase.Technical:
+                case TypeNameCase.low:
                 // Lower case uses the same resource string as upper case.
                 default:
                     return ResourceHelper.GetString("strBeamCouplingPurlin");

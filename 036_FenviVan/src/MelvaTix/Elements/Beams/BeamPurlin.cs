@@ -147,9 +147,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch( nameCase )
             {
-                case TypeNameCase.Singular:
+                case TypeNameCase.eOne:
                     return ResourceHelper.GetString("strBeamPurlin");
-                case TypeNameCase.Plural:
+                case TypeNameCase.ePlural:
                     return ResourceHelper.GetString("strBeamPurlins");
                 default:
                     return ResourceHelper.GetString("strBeamPurlin");

@@ -88,9 +88,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch( nameCase )
             {
-                case TypeNameCase.Singular:
+                case TypeNameCase.eOne:
                     return ResourceHelper.GetString("strBeamRafter");
-                case TypeNameCase.Plural:
+                case TypeNameCase.ePlural:
                     return ResourceHelper.GetString("strBeamRafters");
                 default:
                     return ResourceHelper.GetString("strBeamRafter");

@@ -81,9 +81,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 // Any case other than plural uses the singular name.
                 default:
                     return ResourceHelper.GetString("strTrimmerJoint");
-                case TypeNameCase.Plural:
+                case TypeNameCase.plural:
                     return ResourceHelper.GetString("strTrimmerJoints");
-                case TypeNameCase.Singular:
+                case TypeNameCase.singular:
                     return ResourceHelper.GetString("strTrimmerJoint");
             }
         }

@@ -154,7 +154,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		{
 			switch (nameCase)
 			{
-				case Torvolio.CyGUI.Base.TypeNameCase.Plural:
+				case Torvolio.CyGUI.Base.TypeNameCase.ePlural:
 					return ResourceHelper.GetString("strBeamValleyBoards");
 				default:
 					return ResourceHelper.GetString("strBeamValleyBoard");

@@ -107,9 +107,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch (nameCase)
             {
-                case TypeNameCase.Plural:
+                case TypeNameCase.TypeName_Nominative_Plural:
                     return ResourceHelper.GetString("strCorrugatedSheetElements");
-                case TypeNameCase.Genitive:
+                case TypeNameCase.TypeName_Genitive:
                     return ResourceHelper.GetString("strCorrugatedSheetElementGenitive");
             }
             // Every other case falls back to the singular nominative name.

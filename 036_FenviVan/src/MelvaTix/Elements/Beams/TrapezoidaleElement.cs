@@ -98,18 +98,18 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
             switch (nameCase)
             {
-                case CyGUI.Base.TypeNameCase.Technical:
+                case CyGUI.Base.TypeNameCase.none:
                     {
                         return ResourceHelper.GetString("strTrapezoidaleElement");
                     }
 
-                case CyGUI.Base.TypeNameCase.Plural:
+                case CyGUI.Base.TypeNameCase.plural:
                     {
                         return ResourceHelper.GetString("strTrapezoidaleElements");
                     }
 
                 // Any unlisted case falls back to the singular name.
-                case CyGUI.Base.TypeNameCase.Singular:
+                case CyGUI.Base.TypeNameCase.singular:
                 default:
                     {
                         return ResourceHelper.GetString("strTrapezoidaleElement");

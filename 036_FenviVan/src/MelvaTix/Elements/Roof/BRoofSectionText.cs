@@ -54,11 +54,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             switch (nameCase)
             {
-                case TypeNameCase.Singular:
+                case TypeNameCase.singular:
                     return ResourceHelper.GetString("strRoofSectionTextSingular");
-                case TypeNameCase.Plural:
+                case TypeNameCase.plural:
                     return ResourceHelper.GetString("strRoofSectionTextPlural");
-                case TypeNameCase.Genitive:
+                case TypeNameCase.genitiv:
                     return ResourceHelper.GetString("strRoofSectionTextGenitive");
                 // Other cases fall back to the generic name of the base class.
                 default:

@@ -72,7 +72,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 if (objectDocument != null && objectDocument.DocUndoManager != null)
                 {
-                    var text = GetTypeName(TypeNameCase.Singular);
+                    var text = GetTypeName(TypeNameCase.Undefined);
                     objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, text);
                     objectDocument.DocUndoManager.AddElement(undoRoofShape);
                     return;

@@ -198,13 +198,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
   {
    switch(nameCase)
    {
-    case TypeNameCase.Singular:
-    case TypeNameCase.Plural:
+    case TypeNameCase.Title:
+    case TypeNameCase.Sentence:
     default:
      return ResourceHelper.GetString("strRoofMergeGroup");
-    case TypeNameCase.Genitive:
+    case TypeNameCase.Upper:
      return ResourceHelper.GetString("strRoofMergeGroup");
-    case TypeNameCase.Technical:
+    case TypeNameCase.Lower:
      return ResourceHelper.GetString("strRoofMergeGroup");
    }
   }

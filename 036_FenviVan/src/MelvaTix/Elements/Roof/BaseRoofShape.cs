@@ -2459,9 +2459,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
         {
             switch (nameCase)
             {
-                case TypeNameCase.Singular:
+                case TypeNameCase.Upper:
                     return ResourceHelper.GetString("strBaseRoofShape");
-                case TypeNameCase.Plural:
+                case TypeNameCase.Lower:
                     return ResourceHelper.GetString("strBaseRoofShape");
                 default:
                     return ResourceHelper.GetString("strBaseRoofShape");

@@ -300,13 +300,13 @@ namespace DortaRo.Elements.BarElements
 				// An unknown case falls through to the singular name. Icap uses the same string as
 				// Normal.
 				default:
-				case TypeNameCase.Singular:
+				case TypeNameCase.Normal:
 					return ResourceHelper.GetString("strBar");
 
 				case TypeNameCase.Plural:
 					return ResourceHelper.GetString("strBars");
 
-				case TypeNameCase.LongTypeName:
+				case TypeNameCase.Icap:
 					return ResourceHelper.GetString("strBar");
 			}
 		}

@@ -341,8 +341,8 @@ namespace Torvolio.PlugIns.Converter
 			// Every button flag is passed, so the list dialog shows OK, Cancel, Apply and Help;
 			// the result of the dialog is not used.
 			MaterialHandler MaterialHandler = new MaterialHandler(material);
-			(new CyListDialog(DialogCreateFlags.None|
-							  DialogCreateFlags.None|
+			(new CyListDialog(DialogCreateFlags.OKButton|
+							  DialogCreateFlags.CancelButton|
 							  DialogCreateFlags.ApplyButton|
 							  DialogCreateFlags.HelpButton)).ShowDialog(this, MaterialHandler);	
 		}

@@ -390,7 +390,7 @@ namespace Torvolio.CaltaRa.Controls
             if (e.KeyCode == Keys.Space && e.Control)
             {
                 Torvolio.CyCore.Application.Settings.ShowCommon = true;
-                Torvolio.CyCore.Application.Settings.ShowDialog(Torvolio.CyCore.Application.MDIWindow, DialogCreateFlags.None, 2);
+                Torvolio.CyCore.Application.Settings.ShowDialog(Torvolio.CyCore.Application.MDIWindow, DialogCreateFlags.FloatingCaption, 2);
                 e.Handled = true;
                 return;
             }

@@ -2033,7 +2033,7 @@ namespace Torvolio.CaltaRa.Elements
       // be added by the caller, which keeps one undo entry per tree mutation.
       if (undoMode == Document.UndoMode.CreateItem && this.Document.DocUndoManager.CurrentEntry == null)
       {
-        this.Document.DocUndoManager.OpenEntry(undoType, GetTypeName(TypeNameCase.Singular));
+        this.Document.DocUndoManager.OpenEntry(undoType, GetTypeName(TypeNameCase.Normal));
         this.Document.DocUndoManager.AddElement(this);
         this.Document.DocUndoManager.CloseEntry();
       }

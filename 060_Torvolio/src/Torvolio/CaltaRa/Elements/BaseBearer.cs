@@ -194,7 +194,7 @@ namespace Torvolio.CaltaRa.Elements
         /// <returns>A name that describes the type of object and the passed parameters.</returns>
         public override string GetTypeName (TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Singular)
+            if (nameCase == TypeNameCase.Normal)
             {
                 // Any wall type other than UnderBeam is named as an upstand beam.
                 if (Props.WallType == WallType.UnderBeam)

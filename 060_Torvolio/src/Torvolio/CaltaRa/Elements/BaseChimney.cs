@@ -477,7 +477,7 @@ namespace Torvolio.CaltaRa.Elements
         /// </returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Singular)
+            if (nameCase == TypeNameCase.Configured)
                 return ResourceHelper.GetString("strChimney");
 
             return base.GetTypeName(nameCase);

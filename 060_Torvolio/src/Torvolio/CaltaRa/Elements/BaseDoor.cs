@@ -299,7 +299,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             switch (nameCase)
             {
-                case TypeNameCase.Singular:
+                case TypeNameCase.Lower:
                     return ResourceHelper.GetString("strDoorSingular");
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strDoorPlural");

@@ -334,7 +334,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Singular:
+				case TypeNameCase.Plain:
                     return ResourceHelper.GetString("strHoleSingular");
 				case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strHolePlural");

@@ -252,7 +252,7 @@ namespace Torvolio.CaltaRa.Elements
 
 		public override string GetTypeName(Torvolio.CyGUI.Base.TypeNameCase nameCase)
 		{
-			if (nameCase == Torvolio.CyGUI.Base.TypeNameCase.Singular)
+			if (nameCase == Torvolio.CyGUI.Base.TypeNameCase.SingularUpperCase)
 			{
 				return ResourceHelper.GetString("strInternalCladding");
 			}

@@ -542,7 +542,7 @@ namespace Torvolio.CaltaRa.Elements
 								                                               Document.DocUndoManager.CurrentEntry.Description,
 								                                               Document.DocUndoManager.CurrentEntry.Data);
 								Vector3 moveBy = new Vector3(targetPosition - position);
-								Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Moved, GetTypeName(TypeNameCase.Singular), moveBy);
+								Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Moved, GetTypeName(TypeNameCase.Normal), moveBy);
 								Move(moveBy, true);
 								Document.DocUndoManager.CloseEntry();
 								Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, reshapeEntry.Description, reshapeEntry.Data);
@@ -571,7 +571,7 @@ namespace Torvolio.CaltaRa.Elements
 						UndoRedoEntry reshapeEntry = new UndoRedoEntry(Document.DocUndoManager, UndoManager.UndoType.Changed,
 						                                               Document.DocUndoManager.CurrentEntry.Description,
 						                                               Document.DocUndoManager.CurrentEntry.Data);
-						Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, GetTypeName(TypeNameCase.Singular));
+						Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, GetTypeName(TypeNameCase.Normal));
 						Document.DocUndoManager.AddElement(this);
 						Document.Remove(this, Torvolio.CyCore.Document.UndoMode.None, false, true);
 						Document.DocUndoManager.CloseEntry();

@@ -293,7 +293,7 @@ namespace Torvolio.CaltaRa.Elements
                 AECElement root = GetRoot();
 
                 // open the undo entry and add the element. Undo manager relies only on the root eh element.
-                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.Singular));
+                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.Normal));
                 objectDocument.DocUndoManager.AddElement(root);
             }
         }
@@ -412,7 +412,7 @@ namespace Torvolio.CaltaRa.Elements
         public override string GetTypeName(TypeNameCase nameCase)
         {
             switch (nameCase) {
-                case TypeNameCase.Singular:
+                case TypeNameCase.Normal:
                     return ResourceHelper.GetString("strSolarPanelSingular");
 
                 case TypeNameCase.Plural:

@@ -466,9 +466,9 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Plural:
+				case TypeNameCase.CaseSensitivePlural:
 					return ResourceHelper.GetString("strSolarPlantPlural");
-				case TypeNameCase.Genitive:
+				case TypeNameCase.CaseSensitiveGenetive:
 					return ResourceHelper.GetString("strSolarPlantGenitive");
 			}
 			return ResourceHelper.GetString("strSolarPlantSingular");

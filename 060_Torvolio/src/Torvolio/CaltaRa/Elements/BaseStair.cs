@@ -432,7 +432,7 @@ namespace Torvolio.CaltaRa.Elements
                     return ResourceHelper.GetString("strStair");
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strStairs");
-                case TypeNameCase.Unnamed:
+                case TypeNameCase.NoCase:
                     return ResourceHelper.GetString("strStair");
                 default:
                     return ResourceHelper.GetString("strStair");

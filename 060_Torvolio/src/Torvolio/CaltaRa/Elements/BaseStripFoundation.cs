@@ -112,11 +112,11 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Singular:
+				case TypeNameCase.SingularForm:
 					return Resources.Strings.strStripFoundationSingular;
-				case TypeNameCase.Plural:
+				case TypeNameCase.PluralForm:
 					return Resources.Strings.strStripFoundationPlural;
-				case TypeNameCase.Genitive:
+				case TypeNameCase.GenitiveForm:
 					return Resources.Strings.strStripFoundationGenetive;
 				default:
 					return base.GetTypeName(nameCase);

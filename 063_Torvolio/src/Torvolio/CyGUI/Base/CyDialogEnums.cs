@@ -106,8 +106,9 @@ namespace Torvolio.CyGUI.Base
 	/// Bit flags that may be combined. The values skip 8, 128, 1024 and 2048; new flags must not
 	/// reuse the bits that are already taken.
 	/// </summary>
+	// long: the flags that the dialogs name take more bits than an Int32 has free; no file reads them as an Int32
 	[Flags]
-	public enum DialogCreateFlags
+	public enum DialogCreateFlags : long
 	{
 		None = 0,
 		ApplyButton = 1,
@@ -128,6 +129,30 @@ namespace Torvolio.CyGUI.Base
 		DataFeedbackBottom = 16384,
 		CenterParent = 32768,
 		FixedDialog = 65536,
+		// named by the dialogs that are made with them, each its own bit
+		dcfSimple = 1L << 17,
+		AppFlags = 1L << 18,
+		NoContextHelpButton = 1L << 19,
+		Default = 1L << 20,
+		MaximizeButton = 1L << 21,
+		Standard = 1L << 22,
+		CreateListFromList = 1L << 23,
+		CreateForm_Modeless = 1L << 24,
+		PlacementOnCloseWithSwitch = 1L << 25,
+		SourceStyleBrowse = 1L << 26,
+		ImageStyleNormal = 1L << 27,
+		ShowTree = 1L << 28,
+		Modal = 1L << 29,
+		Preview = 1L << 30,
+		ResetToDefaults = 1L << 31,
+		OKButton = 1L << 32,
+		CancelButton = 1L << 33,
+		OpenBrowserWithLink = 1L << 34,
+		Licensing = 1L << 35,
+		HidePlaces = 1L << 36,
+		AutoAdjustDialogSize = 1L << 37,
+		FloatingCaption = 1L << 38,
+		SizeableWithSizeGrip = 1L << 39,
 		All = ~None,
 	}
 
@@ -263,7 +288,65 @@ namespace Torvolio.CyGUI.Base
 		CaseSensitiveSingular = Singular,
 		// 028_TorvolioPlugInsSolarPlants/src/Flat/GenericFlatOpposed/GenericFlatOpposedElement.cs answers Dative with the genitive
 		// string where its twin 058_Torvolio/src/Torvolio/PlugIns/SolarPlants/Flat/GenericFlatOpposed/GenericFlatOpposedElement.cs answers Genitive
-		Dative = Genitive
+		Dative = Genitive,
+		// named by the objects' type names and their callers, each its own
+		ToLower,
+		AsIs,
+		Single,
+		CollPresentation,
+		Context,
+		PreserveName,
+		SingularCapitalized,
+		PluralCapitalized,
+		Full,
+		Short,
+		ExShort,
+		up,
+		up_m,
+		low,
+		eOne,
+		ePlural,
+		plural,
+		singular,
+		TypeName_Nominative_Plural,
+		TypeName_Genitive,
+		none,
+		genitiv,
+		Undefined,
+		Title,
+		Sentence,
+		Upper,
+		Normal,
+		Icap,
+		FirstUpper,
+		LowerCase,
+		technical,
+		Configured,
+		Plain,
+		SingularUpperCase,
+		NoCase,
+		Genetive,
+		DefaultSingular,
+		DefaultPlural,
+		DefaultGenitive,
+		Nominative,
+		Nominative_Plural,
+		UpperSingular,
+		NAME,
+		CamelCase,
+		Name,
+		SingularText,
+		UpperCase,
+		LocalizedUserName,
+		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/BaseSolarPlant.cs answers CaseSensitivePlural and CaseSensitiveGenetive with the
+		// strings for which its twin 060_Torvolio/src/Brivelin/CyAEC/Elements/BaseSolarPlant.cs answers Plural and Genitive
+		CaseSensitivePlural = Plural,
+		CaseSensitiveGenetive = Genitive,
+		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/BaseStripFoundation.cs answers SingularForm, PluralForm and GenitiveForm with the
+		// strings for which its twin 060_Torvolio/src/Brivelin/CyAEC/Elements/BaseStripFoundation.cs answers Singular, Plural and Genetive
+		SingularForm = Singular,
+		PluralForm = Plural,
+		GenitiveForm = Genetive
 	}
 
 	/// <summary>

@@ -46,7 +46,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		/// <summary>
 		/// Initializes a new instance of the <see cref="BarPositionDialog" /> class.
 		/// </summary>
-		public BarPositionDialog(bool horizontal) : base(DialogCreateFlags.None)
+		public BarPositionDialog(bool horizontal) : base(DialogCreateFlags.AutoAdjustDialogSize)
 		{
 			//
 			// Required for Windows Form Designer support

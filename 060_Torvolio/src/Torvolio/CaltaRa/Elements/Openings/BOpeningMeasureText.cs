@@ -91,7 +91,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
                     return Strings.strOpeningMeasureTextSingular;
                 case TypeNameCase.Plural:
                     return Strings.strOpeningMeasureTextPlural;
-                case TypeNameCase.Genitive:
+                case TypeNameCase.Genetive:
                     return Strings.strOpeningMeasuretextGenetive;
             }
         }

@@ -68,11 +68,11 @@ namespace Torvolio.CaltaRa.Elements.Openings
 				// names.
 				default:
 					return base.GetTypeName(nameCase);
-				case TypeNameCase.Singular:
+				case TypeNameCase.DefaultSingular:
 					return ResourceHelper.GetString("strSillTextSingular");
-				case TypeNameCase.Plural:
+				case TypeNameCase.DefaultPlural:
 					return ResourceHelper.GetString("strSillTextPlural");
-				case TypeNameCase.Genitive:
+				case TypeNameCase.DefaultGenitive:
 					return ResourceHelper.GetString("strSillTextGenitive");
 			}
 		}

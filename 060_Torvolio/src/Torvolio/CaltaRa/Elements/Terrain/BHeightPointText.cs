@@ -50,8 +50,8 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			switch (nameCase) 
 			{
-				case TypeNameCase.Singular: return ResourceHelper.GetString("strTerrainHeightTextSingular");
-				case TypeNameCase.Plural: return ResourceHelper.GetString("strTerrainHeightPlural");
+				case TypeNameCase.Nominative: return ResourceHelper.GetString("strTerrainHeightTextSingular");
+				case TypeNameCase.Nominative_Plural: return ResourceHelper.GetString("strTerrainHeightPlural");
 				case TypeNameCase.Genitive: return ResourceHelper.GetString("strTerrainHeightGenitive");
 				// Other cases fall back to the base class's type name.
 				default: return base.GetTypeName(nameCase);

@@ -235,7 +235,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
     /// <returns>Type name of the Element</returns>
     public override string GetTypeName(TypeNameCase nameCase)
     {
-      if (nameCase == TypeNameCase.Singular)
+      if (nameCase == TypeNameCase.UpperSingular)
         return ResourceHelper.GetString("strTerrain");
 
       return base.GetTypeName(nameCase);

@@ -53,7 +53,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public override string GetTypeName(TypeNameCase nameCase)
 		{
-			if (nameCase == TypeNameCase.Singular)
+			if (nameCase == TypeNameCase.NAME)
 				return ResourceHelper.GetString("strTerrainArea");
 			else
 				return base.GetTypeName(nameCase);

@@ -47,7 +47,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		#region Protected Methods
 		public override string GetTypeName(TypeNameCase nameCase)
 		{
-			if (nameCase == TypeNameCase.Singular)
+			if (nameCase == TypeNameCase.NAME)
 				return ResourceHelper.GetString("strTerrainElement");
 			else
 				return base.GetTypeName(nameCase);

@@ -62,7 +62,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     public override string GetTypeName(TypeNameCase nameCase)
     {
       // Only the CamelCase form has its own resource string. Other cases use the base naming.
-      if (nameCase == TypeNameCase.Singular)
+      if (nameCase == TypeNameCase.CamelCase)
         return ResourceHelper.GetString("strTerrainShaper");
       else
         return base.GetTypeName(nameCase);

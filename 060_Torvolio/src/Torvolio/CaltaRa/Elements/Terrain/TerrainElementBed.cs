@@ -182,7 +182,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     /// <param name="nameCase">Determines the wanted case style. Default = CamelCase.</param>
     public override string GetTypeName(TypeNameCase nameCase)
     {
-      if (nameCase == TypeNameCase.Singular)
+      if (nameCase == TypeNameCase.CamelCase)
         return ResourceHelper.GetString("strTerrainElementBed");
       else
         return base.GetTypeName(nameCase);

@@ -307,7 +307,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			switch ( nameCase )
 			{
-				case TypeNameCase.Singular:
+				case TypeNameCase.Name:
 					return Strings.strEstate;
 			}
 			return base.GetTypeName(nameCase);

@@ -188,7 +188,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// <returns>A human readable name of the type of the element.</returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Singular)
+            if (nameCase == TypeNameCase.CamelCase)
             {
                 return ResourceHelper.GetString("strTerrainElementPath");
             }

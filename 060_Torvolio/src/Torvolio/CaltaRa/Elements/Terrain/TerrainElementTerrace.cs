@@ -136,7 +136,7 @@ namespace  Torvolio.CaltaRa.Elements.Terrain
 
 		public override string GetTypeName(TypeNameCase nameCase)
 		{
-			if(nameCase == TypeNameCase.Singular)
+			if(nameCase == TypeNameCase.SingularText)
 			{
 				return ResourceHelper.GetString("strTerrainElementTerrace");
 			}

@@ -170,7 +170,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public override string GetTypeName( TypeNameCase nameCase)
 		{
-			if( nameCase == TypeNameCase.Singular)
+			if( nameCase == TypeNameCase.UpperCase)
 				return( ResourceHelper.GetString( "strTerrainFormBank"));
 
 			return( base.GetTypeName( nameCase));

@@ -147,7 +147,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     //------------------------------------------------------------------------
     public override string GetTypeName(TypeNameCase nameCase)
     {
-      if (nameCase == TypeNameCase.Singular)
+      if (nameCase == TypeNameCase.Undefined)
         return ResourceHelper.GetString("strTerrainFormPlateau");
 
       return base.GetTypeName(nameCase);

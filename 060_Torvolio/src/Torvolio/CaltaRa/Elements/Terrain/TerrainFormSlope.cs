@@ -166,7 +166,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// <returns>A name determining the type of this object.</returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Singular)
+            if (nameCase == TypeNameCase.LocalizedUserName)
                 return ResourceHelper.GetString("strTerrainFormSlope");
             else
                 return base.GetTypeName(nameCase);
