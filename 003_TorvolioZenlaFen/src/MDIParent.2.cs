@@ -253,15 +253,15 @@ namespace Torvolio.ZenlaFen
         {
             Appearance appearance2 = new Appearance();
             ToolBase tool;
-            if (buttonDescriptor.ButtonType == ButtonType.CheckButton)
+            if (buttonDescriptor.ButtonType == ButtonType.StateButton)
             {
                 tool = new StateButtonTool(buttonDescriptor.ButtonGuid.ToString());
             }
-            else if (buttonDescriptor.ButtonType == ButtonType.PushButton)
+            else if (buttonDescriptor.ButtonType == ButtonType.Button)
             {
                 tool = new ButtonTool(buttonDescriptor.ButtonGuid.ToString());
             }
-            else if (buttonDescriptor.ButtonType == ButtonType.PopupButton)
+            else if (buttonDescriptor.ButtonType == ButtonType.PopupMenu)
             {
                 tool = new PopupMenuTool(buttonDescriptor.ButtonGuid.ToString());
             }

@@ -635,7 +635,7 @@ namespace Torvolio.CyCatalog
 			// 
 			this._CatalogListView.AutoUpdate = true;
 			this._CatalogListView.BorderStyle = System.Windows.Forms.BorderStyle.None;
-			this._CatalogListView.CatalogView = Torvolio.CyGUI.Controls.CatalogViewType.LargeItems;
+			this._CatalogListView.CatalogView = Torvolio.CyGUI.Controls.CatalogViewType.LargeIcon;
 			this._CatalogListView.DisplayFilter = null;
 			resources.ApplyResources(this._CatalogListView, "catListView");
 			this._CatalogListView.HideSelection = false;
@@ -773,7 +773,7 @@ namespace Torvolio.CyCatalog
 					_CatalogListView.InvokeDirUp();
 					break;
 				case "AECElements":
-					currentCategoryType = CatalogCategoryType.AECElements;
+					currentCategoryType = CatalogCategoryType.AEC;
 					UpdateListView();
 					if (SystemConfig.IsDwmCompositionEnabled)
 					{
@@ -864,12 +864,12 @@ namespace Torvolio.CyCatalog
 					// Checked already holds the state after this click.
 					if (((StateButtonTool)_ToolbarsManager.Tools["smallIcons"]).Checked)
 					{
-						_CatalogListView.CatalogView = CatalogViewType.SmallItems;
+						_CatalogListView.CatalogView = CatalogViewType.SmallIcon;
 						producerListView.View = View.SmallIcon;
 					}
 					else
 					{
-						_CatalogListView.CatalogView = CatalogViewType.LargeItems;
+						_CatalogListView.CatalogView = CatalogViewType.LargeIcon;
 						producerListView.View = View.LargeIcon;
 					}
 
@@ -1160,7 +1160,7 @@ namespace Torvolio.CyCatalog
 
 				productPathsNames[ 8 ] = value;
         // update our tree if this value was changed
-        if ( currentCategoryType == CatalogCategoryType.AECElements )
+        if ( currentCategoryType == CatalogCategoryType.AEC )
           UpdateListView();
       }
 		}
@@ -1426,7 +1426,7 @@ namespace Torvolio.CyCatalog
 
 			// In AEC folders the menu depends on whether ".cyg" files are loadable there. The
 			// object menu is assigned only when no context menu is set yet.
-			if (currentCategoryType == CatalogCategoryType.AECElements)
+			if (currentCategoryType == CatalogCategoryType.AEC)
 			{
 				if (_CatalogListView.FilterList.IncludesExtension(".cyg"))
 				{
@@ -1506,10 +1506,10 @@ namespace Torvolio.CyCatalog
 			    case CatalogTreeNodeType.Product:
 				    treeView1_ProductDoubleClick((CatalogTreeNodeProduct) selectedTag, selectedNode);
 				    break;
-			    case CatalogTreeNodeType.Presentation:
+			    case CatalogTreeNodeType.Info:
 				    treeView1_InfoFileDoubleClick((CatalogTreeNodeInfo) selectedTag, selectedNode);
 				    break;
-			    case CatalogTreeNodeType.Information:
+			    case CatalogTreeNodeType.Inet:
 				    treeView1_InetFileDoubleClick((CatalogTreeNodeProducer) selectedTag, selectedNode);
 				    break;
 			    default:
@@ -1555,7 +1555,7 @@ namespace Torvolio.CyCatalog
 			    else
 			    {
 				    var tinfo = new CatalogTreeNodeInfo();
-				    tinfo.NodeType = CatalogTreeNodeType.Presentation;
+				    tinfo.NodeType = CatalogTreeNodeType.Info;
 				    tinfo.PreviewDescription = ResourceHelper.GetString("strNoEntriesAvailableShort");
 
 				    availableProducts = new TreeNode();
@@ -1603,7 +1603,7 @@ namespace Torvolio.CyCatalog
 					else
 					{
               var tinfo = new CatalogTreeNodeInfo() ;
-              tinfo.NodeType = CatalogTreeNodeType.Presentation ;
+              tinfo.NodeType = CatalogTreeNodeType.Info ;
               tinfo.PreviewDescription = ResourceHelper.GetString("strNoEntriesAvailableShort") ;
 
               availableProductCategories = new ArrayList() ;
@@ -2163,7 +2163,7 @@ namespace Torvolio.CyCatalog
       if ( pcDataHandler == null )
         pcDataHandler = new ProducerCatalogDataHandler( GlobalConfig.DatabasePath ) ;
 
-      if ( node.CategoryType == CatalogTreeNodeCategoryType.ExternalDefined )
+      if ( node.CategoryType == CatalogTreeNodeCategoryType.Vicabo )
       {
         // Node has been constructed from Vicabo Info
         var vState = (ProducerCatalogCategoryInformation) ( (CatalogTreeNode) node ).AdvancedDataContainer;
@@ -2194,7 +2194,7 @@ namespace Torvolio.CyCatalog
           _ProducerCatalogTreeView.ShowNodeListForParentNode( vProducts, tn, true ) ;
         }
       }
-      else if ( node.CategoryType == CatalogTreeNodeCategoryType.CatalogIncluded )
+      else if ( node.CategoryType == CatalogTreeNodeCategoryType.Standard )
       {
         ArrayList entries = pcDataHandler.GetItemsForCategory( node, pcCurrentFilter );
         _ProducerCatalogTreeView.ShowNodeListForParentNode(entries, tn, true);
@@ -2299,7 +2299,7 @@ namespace Torvolio.CyCatalog
         foreach ( ProducerCatalogCategoryInformation pcCI in source )
         {
           var info = new CatalogTreeNodeCategory();
-          info.CategoryType = CatalogTreeNodeCategoryType.ExternalDefined;
+          info.CategoryType = CatalogTreeNodeCategoryType.Vicabo;
 			    info.NodeType = CatalogTreeNodeType.Category;
           info.PreviewDescription = pcCI.CategoryDescription;
           info.CategoryDBID = pcCI.CategoryID;
@@ -2491,7 +2491,7 @@ namespace Torvolio.CyCatalog
         case CatalogCategoryType.Objects:
           ContextMenu = objectContextMenu;
           break;
-        case CatalogCategoryType.AECElements:
+        case CatalogCategoryType.AEC:
           if ( _CatalogListView.FilterList.IncludesExtension( ".cyg" ) )
             ContextMenu = objectContextMenu;
           else
@@ -2654,7 +2654,7 @@ namespace Torvolio.CyCatalog
       else
       {
         _ToolbarsManager.Tools[ "AECElements" ].SharedProps.Visible = true;
-        ( (StateButtonTool) _ToolbarsManager.Tools[ "AECElements" ] ).Checked = currentCategoryType == CatalogCategoryType.AECElements;
+        ( (StateButtonTool) _ToolbarsManager.Tools[ "AECElements" ] ).Checked = currentCategoryType == CatalogCategoryType.AEC;
       }
       UpdateCategoryMenuTool( "Objects", CatalogToolbarFlags.NoObjects, CatalogCategoryType.Objects );
       UpdateCategoryMenuTool( "Textures", CatalogToolbarFlags.NoTextures, CatalogCategoryType.Textures );
@@ -2703,7 +2703,7 @@ namespace Torvolio.CyCatalog
       switch ( currentCategoryType )
       {
         case CatalogCategoryType.Objects:
-        case CatalogCategoryType.AECElements:
+        case CatalogCategoryType.AEC:
           fileType = CyFileType.Object;
           break;
         case CatalogCategoryType.Graphics2D:
@@ -2730,7 +2730,7 @@ namespace Torvolio.CyCatalog
 
     private bool IsOpenFileSupported()
     {
-      return currentCategoryType == CatalogCategoryType.Objects || currentCategoryType == CatalogCategoryType.AECElements || currentCategoryType == CatalogCategoryType.Graphics2D;
+      return currentCategoryType == CatalogCategoryType.Objects || currentCategoryType == CatalogCategoryType.AEC || currentCategoryType == CatalogCategoryType.Graphics2D;
     }
 
     private FileTypeDescriptionList GetFilterListDescriptions()
@@ -2743,7 +2743,7 @@ namespace Torvolio.CyCatalog
           return IOManager.IORegistry[ CyFileType.Mesh ].LoadableFileTypes;
         case CatalogCategoryType.Textures:
         case CatalogCategoryType.Backgrounds:
-        case CatalogCategoryType.NormalMaps:
+        case CatalogCategoryType.BumpMaps:
           return IOManager.IORegistry[ CyFileType.Image ].LoadableFileTypes;
         case CatalogCategoryType.Materials:
           return IOManager.IORegistry[ CyFileType.Material ].LoadableFileTypes;
@@ -2753,7 +2753,7 @@ namespace Torvolio.CyCatalog
           return IOManager.IORegistry[ CyFileType.Symbol ].LoadableFileTypes;
         case CatalogCategoryType.ObjectGroups:
           return IOManager.IORegistry[ CyFileType.ObjectGroups ].LoadableFileTypes;
-        case CatalogCategoryType.Railings:
+        case CatalogCategoryType.Profiles:
           return IOManager.IORegistry[ CyFileType.Railings ].LoadableFileTypes;
         // Categories without a registered loader type get no filter list.
         default:

@@ -1001,11 +1001,11 @@ namespace Torvolio.CyCatalog
 			{
 				CatalogTreeNodeCategory theCategoryNode = new CatalogTreeNodeCategory();
 
-				theCategoryNode.NodeType			= CatalogTreeNodeType.Category;
+				theCategoryNode.NodeType			= CatalogTreeNodeType.CATEGORY_LIST;
                 theCategoryNode.PreviewDescription = item.Current.GetAttribute(this.strNameAttribute,"");
 				theCategoryNode.RootDirectory		= directoryName;
                 theCategoryNode.CategoryDBID = item.Current.GetAttribute(this.strPiIDAttribute, "");
-				theCategoryNode.CategoryType		= CatalogTreeNodeCategoryType.CatalogIncluded;
+				theCategoryNode.CategoryType		= CatalogTreeNodeCategoryType.CATEGORY_LIST;
 
 				return theCategoryNode;
 			}
@@ -1024,7 +1024,7 @@ namespace Torvolio.CyCatalog
 			{
 				CatalogTreeNodeProduct theAssemblyNode = new CatalogTreeNodeProduct();
 
-				theAssemblyNode.NodeType                = CatalogTreeNodeType.Product;
+				theAssemblyNode.NodeType                = CatalogTreeNodeType.ASSEMBLY_LIST;
                 theAssemblyNode.PreviewDescription      = item.Current.GetAttribute(this.strNameAttribute, "");
 				theAssemblyNode.RootDirectory			= directoryName;
                 theAssemblyNode.AssemblyDBID			= item.Current.GetAttribute(this.strPiIDAttribute, "");

@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.SolarPlants
 		}
 		protected override void OnShown(EventArgs e)
 		{
-			this.alphaFormsTransformer.Fade(FadeType.FadeIn, false, false, 250);
+			this.alphaFormsTransformer.Fade(FadeType.In, false, false, 250);
 			base.OnShown(e);
 		}
 		protected override void OnMove(EventArgs e)
@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.SolarPlants
 		}
 		protected override void OnClosing(System.ComponentModel.CancelEventArgs e)
 		{
-			this.alphaFormsTransformer.Fade(FadeType.FadeOut, true, false, 250);
+			this.alphaFormsTransformer.Fade(FadeType.Out, true, false, 250);
 			base.OnClosing(e);
 		}
 

@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 			// 
 			// catalogFileSelector
 			// 
-			this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.AECElements;
+			this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.CassettePartConstruction;
 			resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
 			this.catalogFileSelector.Name = "catalogFileSelector";
 			this.catalogFileSelector.SplitButton = false;

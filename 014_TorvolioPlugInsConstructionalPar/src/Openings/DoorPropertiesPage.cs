@@ -599,7 +599,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // 
             // catalogFileSelector
             // 
-            catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
+            catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Furniture;
             resources.ApplyResources(catalogFileSelector, "catalogFileSelector");
             catalogFileSelector.Name = "catalogFileSelector";
             catalogFileSelector.SplitButton = false;

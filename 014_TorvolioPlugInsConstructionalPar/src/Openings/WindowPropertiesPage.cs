@@ -529,7 +529,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // 
             // catalogFileSelector
             // 
-            catalogFileSelector.Category = CatalogCategoryType.Objects;
+            catalogFileSelector.Category = CatalogCategoryType.Model;
             resources.ApplyResources(catalogFileSelector, "catalogFileSelector");
             catalogFileSelector.Name = "catalogFileSelector";
             catalogFileSelector.SplitButton = false;

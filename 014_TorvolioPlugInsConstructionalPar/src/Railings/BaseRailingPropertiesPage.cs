@@ -409,13 +409,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     // controls are set up.
                     this.props.Materials.InstantiateVisuMaterials(false);
                     this.props.Materials.UpdateVisuMaterials(this.visualizationMaterials);
-                    this.railingCatalogSelector.Category = CatalogCategoryType.Objects;
+                    this.railingCatalogSelector.Category = CatalogCategoryType.Object;
                     this.railingCatalogSelector.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Railings];
-                    this.objectFileSelector.Category = CatalogCategoryType.Objects;
+                    this.objectFileSelector.Category = CatalogCategoryType.Undefined;
                     this.objectFileSelector.File = IOManager.IORegistry[CyFileType.TriangularGrid].DefaultPaths.GetAbsolutePath(this.props.ObjFile);
-                    this.finalFileSelector.Category = CatalogCategoryType.Objects;
+                    this.finalFileSelector.Category = CatalogCategoryType.Undefined;
                     this.finalFileSelector.File = Path.Combine(GlobalConfig.CatalogPath, this.props.FinalFile);
-                    this.customFillingSelector.Category = CatalogCategoryType.Objects;
+                    this.customFillingSelector.Category = CatalogCategoryType.Undefined;
                     IORegister triangularGridIO = IOManager.IORegistry[CyFileType.TriangularGrid];
                     this.customFillingSelector.File = triangularGridIO.DefaultPaths.GetAbsolutePath(@"*Aussen\Haus\Balkon\Fuellung\fuellung1.cyg");
                 }

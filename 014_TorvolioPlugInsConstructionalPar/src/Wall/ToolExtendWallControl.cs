@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall {
             resources.ApplyResources(lblLength, "lblLength");
             lblLength.Name = "lblLength";
             edtLength.BackColor = Color.Transparent;
-            edtLength.LabelVisibility = LabelVisibility.Never;
+            edtLength.LabelVisibility = LabelVisibility.None;
             resources.ApplyResources(edtLength, "edtLength");
             edtLength.Name = "edtLength";
             edtLength.ValueType = NumericValueType.Length;

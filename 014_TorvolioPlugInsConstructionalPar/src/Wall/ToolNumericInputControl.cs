@@ -191,7 +191,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall {
             resources.ApplyResources(lblLength, "lblLength");
             lblLength.Name = "lblLength";
             edtLength.BackColor = Color.Transparent;
-            edtLength.LabelVisibility = LabelVisibility.Never;
+            edtLength.LabelVisibility = LabelVisibility.None;
             edtLength.LabelWidth = 24;
             resources.ApplyResources(edtLength, "edtLength");
             edtLength.MaxValue = 10000.0;
@@ -229,7 +229,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall {
             btnCancelAll.Click += BtnCancelAll_Click;
             edtAngle.BackColor = Color.Transparent;
             resources.ApplyResources(edtAngle, "edtAngle");
-            edtAngle.LabelVisibility = LabelVisibility.Never;
+            edtAngle.LabelVisibility = LabelVisibility.None;
             edtAngle.LabelWidth = 24;
             edtAngle.MaxValue = 6.283185307179586;
             edtAngle.MinValue = -6.283185307179586;

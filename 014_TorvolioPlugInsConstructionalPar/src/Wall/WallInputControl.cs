@@ -391,7 +391,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			componentResourceManager.ApplyResources(this.label1, "label1");
 			this.label1.Name = "label1";
 			this.numAngle.BackColor = Color.Transparent;
-			this.numAngle.LabelVisibility = LabelVisibility.Never;
+			this.numAngle.LabelVisibility = LabelVisibility.Invisible;
 			componentResourceManager.ApplyResources(this.numAngle, "numAngle");
 			this.numAngle.MaxValue = 6.2831853071795862;
 			this.numAngle.MinValue = -6.2831853071795862;
@@ -401,7 +401,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.numAngle.ValueChanging += new EventHandler(this.numAngle_ValueChanging);
 			this.numAngle.ValueChanged += new EventHandler(this.numAngle_ValueChanged);
 			this.numDistance.BackColor = Color.Transparent;
-			this.numDistance.LabelVisibility = LabelVisibility.Never;
+			this.numDistance.LabelVisibility = LabelVisibility.Invisible;
 			componentResourceManager.ApplyResources(this.numDistance, "numDistance");
 			this.numDistance.Name = "numDistance";
 			this.numDistance.ValueType = NumericValueType.Length;

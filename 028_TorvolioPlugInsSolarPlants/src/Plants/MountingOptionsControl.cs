@@ -831,7 +831,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // 
             // catalogFileSelector
             // 
-            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
+            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.SolarPanel;
             this.catalogFileSelector.DisplayFilter = null;
             resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
             this.catalogFileSelector.Name = "catalogFileSelector";

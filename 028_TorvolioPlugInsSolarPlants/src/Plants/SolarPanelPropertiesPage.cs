@@ -392,7 +392,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // 
             // catalogFileSelector
             // 
-            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
+            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Modules;
             this.catalogFileSelector.DisplayFilter = null;
             resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
             this.catalogFileSelector.Name = "catalogFileSelector";

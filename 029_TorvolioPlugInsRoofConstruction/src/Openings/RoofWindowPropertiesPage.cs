@@ -311,7 +311,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
             // 
             // catalogFileSelector
             // 
-            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.AECElements;
+            this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Openings;
             resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
             this.catalogFileSelector.Name = "catalogFileSelector";
             this.catalogFileSelector.SplitButton = false;

@@ -242,7 +242,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			// 
 			// catalogFileSelector
 			// 
-			this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.AECElements;
+			this.catalogFileSelector.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.SolarPanelModule;
 			resources.ApplyResources(this.catalogFileSelector, "catalogFileSelector");
 			this.catalogFileSelector.Name = "catalogFileSelector";
 			this.catalogFileSelector.SplitButton = false;

@@ -282,11 +282,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.SetMaterialsAndTransforms();
 
           // file selectors
-          this.cfsSegmentCatalog.Category = CatalogCategoryType.Railings;
+          this.cfsSegmentCatalog.Category = CatalogCategoryType.Primitives;
           this.cfsSegmentCatalog.FileTypeCategory = IOManager.IOCategories[AECCategoryType.Fences];
-          this.cfsObjFile.Category = CatalogCategoryType.Objects;
+          this.cfsObjFile.Category = CatalogCategoryType.None;
           this.cfsObjFile.File = Path.Combine(GlobalConfig.CatalogPath, this.renderPostProperties.ObjFile);
-          this.cfsFinalFile.Category = CatalogCategoryType.Objects;
+          this.cfsFinalFile.Category = CatalogCategoryType.None;
           this.cfsFinalFile.File = Path.Combine(GlobalConfig.CatalogPath, this.renderPostProperties.ObjFile);
           this.cfsSolidTexture.Category = CatalogCategoryType.Textures;
           IORegister textureFileType = IOManager.IORegistry[CyFileType.Bitmap];

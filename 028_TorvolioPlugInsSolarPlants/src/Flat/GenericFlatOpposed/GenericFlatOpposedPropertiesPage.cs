@@ -763,7 +763,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             // 
             // cboFile
             // 
-            this.cboFile.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
+            this.cboFile.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.ProductsAsm;
             this.cboFile.DisplayFilter = null;
             resources.ApplyResources(this.cboFile, "catalogFileSelector");
             this.cboFile.Name = "catalogFileSelector";

@@ -10,7 +10,7 @@ namespace Torvolio.CyGUI
 	public class ButtonDescriptor
 	{
 		private Guid buttonGuid = Guid.Empty;
-		private ButtonType buttonType = ButtonType.PushButton;
+		private ButtonType buttonType = ButtonType.Button;
 		private Image buttonImage;
 		private string toolTip = string.Empty;
 		private ButtonClickHandler clickHandler;

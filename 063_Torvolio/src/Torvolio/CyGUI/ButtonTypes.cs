@@ -12,7 +12,11 @@ namespace Torvolio.CyGUI
 	{
 		PopupButton,
 		PushButton,
-		CheckButton
+		CheckButton,
+		// the kinds that the window's temporary how-buttons are made for (003_TorvolioZenlaFen/src/MDIParent.2.cs), each its own
+		StateButton,
+		Button,
+		PopupMenu
 	}
 
 }

@@ -651,7 +651,7 @@ namespace Torvolio.PlugIns.StartWizard
             // 
             this.numUserScale.BackColor = Color.Transparent;
             resources.ApplyResources(this.numUserScale, "numUserScale");
-            this.numUserScale.LabelVisibility = LabelVisibility.Never;
+            this.numUserScale.LabelVisibility = LabelVisibility.Hidden;
             this.numUserScale.MaxValue = 200d;
             this.numUserScale.Name = "numUserScale";
             this.numUserScale.Value = 20d;

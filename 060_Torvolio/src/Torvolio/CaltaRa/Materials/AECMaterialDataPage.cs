@@ -276,7 +276,7 @@ namespace Torvolio.CaltaRa.Materials
             // numTemperatureStrainRatio
             // 
             this.numTemperatureStrainRatio.BackColor = System.Drawing.Color.Transparent;
-            this.numTemperatureStrainRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numTemperatureStrainRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numTemperatureStrainRatio.LabelWidth = 48;
             resources.ApplyResources(this.numTemperatureStrainRatio, "numTemperatureStrainRatio");
             this.numTemperatureStrainRatio.MaxValue = 100000D;
@@ -286,7 +286,7 @@ namespace Torvolio.CaltaRa.Materials
             // numPoissonRatio
             // 
             this.numPoissonRatio.BackColor = System.Drawing.Color.Transparent;
-            this.numPoissonRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numPoissonRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numPoissonRatio.LabelWidth = 48;
             resources.ApplyResources(this.numPoissonRatio, "numPoissonRatio");
             this.numPoissonRatio.MaxValue = 100000D;
@@ -381,7 +381,7 @@ namespace Torvolio.CaltaRa.Materials
             // numDiffusionResistanceMax
             // 
             this.numDiffusionResistanceMax.BackColor = System.Drawing.Color.Transparent;
-            this.numDiffusionResistanceMax.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numDiffusionResistanceMax.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numDiffusionResistanceMax.LabelWidth = 48;
             resources.ApplyResources(this.numDiffusionResistanceMax, "numDiffusionResistanceMax");
             this.numDiffusionResistanceMax.MaxValue = 100000D;
@@ -390,7 +390,7 @@ namespace Torvolio.CaltaRa.Materials
             // numDiffusionResistanceMin
             // 
             this.numDiffusionResistanceMin.BackColor = System.Drawing.Color.Transparent;
-            this.numDiffusionResistanceMin.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numDiffusionResistanceMin.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numDiffusionResistanceMin.LabelWidth = 48;
             resources.ApplyResources(this.numDiffusionResistanceMin, "numDiffusionResistanceMin");
             this.numDiffusionResistanceMin.MaxValue = 100000D;

@@ -48,6 +48,9 @@ namespace Torvolio.CyGUI.Controls
 				case CatalogCategoryType.Projects:
 					return CyFileType.Document;
 				case CatalogCategoryType.Graphics2D:
+				case CatalogCategoryType.Symbol:
+				case CatalogCategoryType.SymbolFile2D:
+				case CatalogCategoryType.Symbols_2D:
 					return CyFileType.Symbol;
 				case CatalogCategoryType.Patterns:
 					return CyFileType.Pattern;

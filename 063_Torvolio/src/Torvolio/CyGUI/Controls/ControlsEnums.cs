@@ -17,6 +17,31 @@ namespace Torvolio.CyGUI.Controls
 		Railings,
 		// named by the ACP loader
 		Doors,
+		// named by the catalog and the pages' catalog file selectors, each its own
+		BumpMaps,
+		Profiles,
+		Undefined,
+		Object,
+		None,
+		Furniture,
+		Model,
+		CassettePartConstruction,
+		ProductsAsm,
+		SolarPanel,
+		Modules,
+		Openings,
+		Primitives,
+		Symbol,
+		SymbolFile2D,
+		SymbolFile3D,
+		Symbols_2D,
+		Objects_3D,
+		// 029_TorvolioPlugInsRoofConstruction/src/RoofPanels/SolarPanelPropertiesPage.cs sets catalogFileSelector.Category to
+		// SolarPanelModule where its twin 028_TorvolioPlugInsSolarPlants/src/Plants/SolarPanelPropertiesPage.cs sets it to Modules
+		SolarPanelModule = Modules,
+		// 019_TorvolioCyCatalog/src/Catalog.cs indexes its category folder names by (int)currentCategoryType and names slot 8,
+		// AECElements, "AEC"; the catalog sets and tests its AEC category as AEC
+		AEC = AECElements,
 	}
 
 	/// <summary>
@@ -26,7 +51,11 @@ namespace Torvolio.CyGUI.Controls
 	{
 		SmallItems = 3,
 		LargeItems = 0,
-		Details = 1
+		Details = 1,
+		// CatalogListView.CatalogView (063_Torvolio/src/Torvolio/CyGUI/Controls/CatalogListView.cs) compares the value with the list
+		// view's View by number: View.LargeIcon is 0, LargeItems; View.SmallIcon is 2
+		LargeIcon = LargeItems,
+		SmallIcon = 2
 	}
 
 	internal enum DefaultIconType
@@ -65,7 +94,13 @@ namespace Torvolio.CyGUI.Controls
 	{
 		Default,
 		Never,
-		Always
+		Always,
+		// named by the pages' numeric editors, each its own
+		Hidden,
+		None,
+		Invisible,
+		Label,
+		Inner
 	}
 
 	/// <summary>

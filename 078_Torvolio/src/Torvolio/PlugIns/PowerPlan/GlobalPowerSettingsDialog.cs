@@ -25,8 +25,8 @@ namespace Torvolio.PlugIns.PowerPlan
                     // selector falls to Object; this must run before AssignItem, which overwrites
                     // every Tag with the item.
                     selector.Category = selector.Tag?.ToString() == "Symbol"
-                        ? CatalogCategoryType.Graphics2D
-                        : CatalogCategoryType.Objects;
+                        ? CatalogCategoryType.Symbol
+                        : CatalogCategoryType.Object;
                 }
             }
 

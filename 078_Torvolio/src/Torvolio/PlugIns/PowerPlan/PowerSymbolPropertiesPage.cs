@@ -95,10 +95,10 @@ namespace Torvolio.PlugIns.PowerPlan
                 // Work on a copy of the parent symbol so the preview never alters the placed
                 // symbol.
                 this.symbolParent = new PowerSymbol(symbolProperties.Parent as PowerSymbol);
-                catalogSymbol.Category = CatalogCategoryType.Graphics2D;
+                catalogSymbol.Category = CatalogCategoryType.SymbolFile2D;
                 catalogSymbol.File = IOManager.IORegistry[CyFileType.SymbolFile2D].DefaultPaths.GetAbsolutePath(symbolProperties.SymbolFile);
 
-                catalogObject.Category = CatalogCategoryType.Objects;
+                catalogObject.Category = CatalogCategoryType.SymbolFile3D;
                 catalogObject.File = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetAbsolutePath(symbolProperties.Object3D);
 
 

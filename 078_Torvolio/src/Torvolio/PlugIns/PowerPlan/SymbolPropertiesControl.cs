@@ -30,11 +30,11 @@ namespace Torvolio.PlugIns.PowerPlan
       }
       else
       {
-        catalogSymbol.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Graphics2D;
+        catalogSymbol.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Symbols_2D;
         // The stored file names are relative to the catalog root.
         catalogSymbol.File = Path.Combine(GlobalConfig.CatalogPath, ps.SymbolFile);
 
-        catalogObject.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
+        catalogObject.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects_3D;
         catalogObject.File = Path.Combine(GlobalConfig.CatalogPath, PowerPlan.objectsPath, ps.Object3D);
       }
 

@@ -116,7 +116,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             // edtLength
             // 
             this.edtLength.BackColor = System.Drawing.Color.Transparent;
-            this.edtLength.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Always;
+            this.edtLength.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Label;
             resources.ApplyResources(this.edtLength, "edtLength");
             this.edtLength.Name = "edtLength";
             this.edtLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;

@@ -86,10 +86,10 @@ namespace Torvolio.CyGUI.Controls.AlphaForms
 			}
 			this.StopFade();
 			this.fadeFrom = form.Opacity;
-			this.fadeTo = type == FadeType.FadeIn ? 1.0 : 0.0;
+			this.fadeTo = type == FadeType.FadeIn || type == FadeType.In ? 1.0 : 0.0;
 			this.fadeDuration = Math.Max(0, milliseconds);
 			this.fadeStartTime = DateTime.Now;
-			this.closeWhenFaded = closeWhenDone && type == FadeType.FadeOut;
+			this.closeWhenFaded = closeWhenDone && (type == FadeType.FadeOut || type == FadeType.Out);
 
 			if (wait || this.fadeDuration == 0)
 			{

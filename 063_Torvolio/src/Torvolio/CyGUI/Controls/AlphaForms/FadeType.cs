@@ -14,6 +14,9 @@ namespace Torvolio.CyGUI.Controls.AlphaForms
 		/// <summary>
 		/// Form should fade out.
 		/// </summary>
-		FadeOut
+		FadeOut,
+		// named by the solar widget, each its own
+		In,
+		Out
 	}
 }

@@ -15,7 +15,11 @@ namespace Torvolio.CyGUI.Controls.CatalogTreeView
 		/// Category is included in the main tree-view XML document.
 		/// Child nodes are defined in the same XML file.
 		/// </summary>
-		CatalogIncluded
+		CatalogIncluded,
+		// named by the catalog and its producer catalog handler, each its own
+		Vicabo,
+		Standard,
+		CATEGORY_LIST
 	} // CatalogTreeNodeCategoryType
 
 
@@ -44,7 +48,12 @@ namespace Torvolio.CyGUI.Controls.CatalogTreeView
 		/// <summary>
 		/// Node is a presentation-node.
 		/// </summary>
-		Presentation
+		Presentation,
+		// named by the catalog and its producer catalog handler, each its own
+		Info,
+		Inet,
+		CATEGORY_LIST,
+		ASSEMBLY_LIST
 	} // CatalogTreeNodeType
 
 
