@@ -217,7 +217,7 @@ namespace Torvolio.CyCatalog
 
         private void OnViewClick(object sender, System.EventArgs e)
         {
-            CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.None);
+            CyListDialog cyListDialog = new CyListDialog(CyGUI.Base.DialogCreateFlags.MaximizeButton);
             // Changes are applied to the preview only on OK.
             if (System.Windows.Forms.DialogResult.OK == cyListDialog.ShowDialog(this, this.visuSettings))
             {
@@ -464,21 +464,21 @@ namespace Torvolio.CyCatalog
             componentResourceManager.ApplyResources(this.numDepth, "numDepth");
             this.numDepth.Name = "numDepth";
             this.numDepth.Value = 1.0;
-            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numDepth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Floating;
             this.numHeight.BackColor = System.Drawing.Color.Transparent;
             this.numHeight.Editable = false;
             this.numHeight.LabelWidth = 24;
             componentResourceManager.ApplyResources(this.numHeight, "numHeight");
             this.numHeight.Name = "numHeight";
             this.numHeight.Value = 1.0;
-            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numHeight.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Floating;
             this.numWidth.BackColor = System.Drawing.Color.Transparent;
             this.numWidth.Editable = false;
             this.numWidth.LabelWidth = 24;
             componentResourceManager.ApplyResources(this.numWidth, "numWidth");
             this.numWidth.Name = "numWidth";
             this.numWidth.Value = 1.0;
-            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.numWidth.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Floating;
             this.lblPathValue.BackColor = System.Drawing.Color.Transparent;
             this.lblPathValue.ForeColor = System.Drawing.SystemColors.ControlText;
             componentResourceManager.ApplyResources(this.lblPathValue, "lblPathValue");

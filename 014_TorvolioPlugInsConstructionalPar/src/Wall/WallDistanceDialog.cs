@@ -17,7 +17,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         /// typing and again once the value is done.
         /// </summary>
         public WallDistanceDialog()
-          : base(DialogCreateFlags.None)
+          : base(DialogCreateFlags.dcfSimple)
         {
             this.InitializeComponent();
             this.initiallyFocusedControl = (Control)this.edtDistance;
@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             componentResourceManager.ApplyResources((object)this.edtDistance, "edtDistance");
             this.edtDistance.Name = "edtDistance";
             this.edtDistance.Value = 1.0;
-            this.edtDistance.ValueType = NumericValueType.Common;
+            this.edtDistance.ValueType = NumericValueType.Decimal;
             componentResourceManager.ApplyResources((object)this.lblDistance, "lblDistance");
             this.lblDistance.Name = "lblDistance";
             componentResourceManager.ApplyResources((object)this, "$this");

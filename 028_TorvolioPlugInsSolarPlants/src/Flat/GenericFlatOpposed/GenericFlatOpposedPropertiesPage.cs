@@ -763,7 +763,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             // 
             // cboFile
             // 
-            this.cboFile.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.Objects;
+            this.cboFile.Category = Torvolio.CyGUI.Controls.CatalogCategoryType.ProductsAsm;
             this.cboFile.DisplayFilter = null;
             resources.ApplyResources(this.cboFile, "catalogFileSelector");
             this.cboFile.Name = "catalogFileSelector";
@@ -786,7 +786,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             resources.ApplyResources(this.numPeakPower, "numPeakPower");
             this.numPeakPower.MaxValue = 10000;
             this.numPeakPower.Name = "numPeakPower";
-            this.numPeakPower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Power;
+            this.numPeakPower.ValueType = Torvolio.CyGUI.Controls.NumericValueType.PowerShort;
             // 
             // lblDepth
             // 

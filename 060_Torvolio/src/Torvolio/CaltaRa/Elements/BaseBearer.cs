@@ -139,16 +139,16 @@ namespace Torvolio.CaltaRa.Elements
 
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.Unknown:
+                case DialogChangeReason.Initialization:
             UpdateGeometry ();
                 break;
-                case DialogChangeReason.ApplyData:
+                case DialogChangeReason.Defaults:
                     {
                         // Defaults only reset the display materials; geometry is left as it is.
                         ResetVisualizationMaterials ();
                         break;
                     }
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.DataChanged:
                     {
                         break;
                     }
@@ -194,7 +194,7 @@ namespace Torvolio.CaltaRa.Elements
         /// <returns>A name that describes the type of object and the passed parameters.</returns>
         public override string GetTypeName (TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Singular)
+            if (nameCase == TypeNameCase.Normal)
             {
                 // Any wall type other than UnderBeam is named as an upstand beam.
                 if (Props.WallType == WallType.UnderBeam)
@@ -234,9 +234,9 @@ namespace Torvolio.CaltaRa.Elements
             IList dialogPages = AddDialogPages (args);
             // Data changes are only passed on when applied, which is why OnAppliedData handles the
             // rebuild.
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-            args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.ViaApply;
+            args.PageDialog.DefaultsEventHandling = PageEventHandlingType.TewakeGeometry;
+            args.PageDialog.PreviewEventHandling = PageEventHandlingType.PassThroughOnly;
 
             return (dialogPages);
         }

@@ -157,8 +157,8 @@ namespace Torvolio.CaltaRa.Elements
 
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.ApplyData:
-				case DialogChangeReason.Unknown:
+				case DialogChangeReason.Applied:
+				case DialogChangeReason.Reset:
 				{
 					// Position and height are updated only when the cut-out's own settings were
 					// applied or reset.
@@ -233,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements
 			IList objectProps = AddDialogPages(args);
 
 			// Changes in the dialog show in the drawing before they are applied.
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.EnablePreview;
 
 			return objectProps;
 		}

@@ -440,10 +440,10 @@ namespace Torvolio.CaltaRa.Elements
 			{
 				// While the dialog input is invalid, only the visualization is refreshed and the
 				// geometry is left as it is.
-				case DialogChangeReason.Unknown:
+				case DialogChangeReason.ValidationError:
 					UpdateVisuObject();
 					break;
-				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.ValidationSuccessful:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
@@ -645,9 +645,9 @@ namespace Torvolio.CaltaRa.Elements
 			RoofsectionsSetParent();
 
 			// data don't need analysis
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.None;
+			args.PageDialog.DefaultsEventHandling = PageEventHandlingType.None;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.None;
 			
 			return result;
 		}

@@ -196,8 +196,8 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.ApplyData:
-				case DialogChangeReason.FinishingDialog:
+				case DialogChangeReason.OK:
+				case DialogChangeReason.Cancel:
 					{
 						// A dialog close with no data is treated as a full property change.
 						UpdateHole(eventArgs.Data == null || eventArgs.Data is BaseHoleProperties, true);
@@ -334,7 +334,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Singular:
+				case TypeNameCase.Plain:
                     return ResourceHelper.GetString("strHoleSingular");
 				case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strHolePlural");
@@ -354,7 +354,7 @@ namespace Torvolio.CaltaRa.Elements
 			IList targetObjectPropPages = this.AddDialogPages(args);
 			// The dialog previews on every property change. This works together with the shared
 			// preview properties set up in the constructor.
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.OnPropertyChanged;
 			return targetObjectPropPages;
 		}
 		#endregion

@@ -103,12 +103,12 @@ namespace Torvolio.CaltaRa.Elements
 				// the visual only, and Interactive and all other reasons change nothing.
 				default:
 					return;
-				case Torvolio.CyGUI.Base.DialogChangeReason.NonVisualParamChanged:
+				case Torvolio.CyGUI.Base.DialogChangeReason.DialogDataChange:
 					break;
-				case Torvolio.CyGUI.Base.DialogChangeReason.VisualParamChanged:
+				case Torvolio.CyGUI.Base.DialogChangeReason.PreviewInit:
 					UpdateVisualizationObject();
 					return;
-				case Torvolio.CyGUI.Base.DialogChangeReason.VisualHelperChanged:
+				case Torvolio.CyGUI.Base.DialogChangeReason.Interactive:
 					return;
 			}
 			ConstructSolidGeometry();
@@ -252,7 +252,7 @@ namespace Torvolio.CaltaRa.Elements
 
 		public override string GetTypeName(Torvolio.CyGUI.Base.TypeNameCase nameCase)
 		{
-			if (nameCase == Torvolio.CyGUI.Base.TypeNameCase.Singular)
+			if (nameCase == Torvolio.CyGUI.Base.TypeNameCase.SingularUpperCase)
 			{
 				return ResourceHelper.GetString("strInternalCladding");
 			}
@@ -267,9 +267,9 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			IList list = AddDialogPages(args);
 			// Custom handling lets OnAppliedData receive data, defaults and preview events itself.
-			args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.DefaultsEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
-			args.PageDialog.PreviewEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
+			args.PageDialog.DefaultsEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
+			args.PageDialog.PreviewEventHandling = Torvolio.CyGUI.Base.PageEventHandlingType.PageCustomHandling;
 			return list;
 		}
 

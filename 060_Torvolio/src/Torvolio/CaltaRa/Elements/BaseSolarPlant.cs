@@ -128,10 +128,10 @@ namespace Torvolio.CaltaRa.Elements
 			}
 			switch (eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.NonVisualParamChanged:
+				case DialogChangeReason.ValueChanged:
 					UpdateSolarPlant(true, true, true, false);
 					break;
-				case DialogChangeReason.VisualParamChanged:
+				case DialogChangeReason.ImageChanged:
 					UpdateSolarPlant(false, false, true, false);
 					break;
 			}
@@ -466,9 +466,9 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			switch (nameCase)
 			{
-				case TypeNameCase.Plural:
+				case TypeNameCase.CaseSensitivePlural:
 					return ResourceHelper.GetString("strSolarPlantPlural");
-				case TypeNameCase.Genitive:
+				case TypeNameCase.CaseSensitiveGenetive:
 					return ResourceHelper.GetString("strSolarPlantGenitive");
 			}
 			return ResourceHelper.GetString("strSolarPlantSingular");
@@ -478,7 +478,7 @@ namespace Torvolio.CaltaRa.Elements
 		{
 			if (args == null) return null;
 			IList pageList = AddDialogPages(args);
-			args.PageDialog.PreviewEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.PreviewEventHandling = PageEventHandlingType.IgnoreEvents;
 			return pageList;
 		}
 

@@ -147,11 +147,11 @@ namespace Torvolio.CaltaRa.Elements
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.PreviewBtn:
                     this.UpdateVisualizationObject();
                     return;
 
-                case DialogChangeReason.NonVisualParamChanged:
+                case DialogChangeReason.DataBtn:
                     this.ConstructSolidGeometry();
                     this.visualizationObject = 
                         this.CreateVisualizationObject();
@@ -432,7 +432,7 @@ namespace Torvolio.CaltaRa.Elements
                     return ResourceHelper.GetString("strStair");
                 case TypeNameCase.Plural:
                     return ResourceHelper.GetString("strStairs");
-                case TypeNameCase.Unnamed:
+                case TypeNameCase.NoCase:
                     return ResourceHelper.GetString("strStair");
                 default:
                     return ResourceHelper.GetString("strStair");
@@ -444,11 +444,11 @@ namespace Torvolio.CaltaRa.Elements
             args.PageDialog.Text = ResourceHelper.GetString("strStair");
             IList result = this.AddDialogPages(args);
             args.PageDialog.DataEventHandling = 
-                PageEventHandlingType.FirstPageDataObject;
+                PageEventHandlingType.NotHandledByAplication;
             args.PageDialog.DefaultsEventHandling = 
-                PageEventHandlingType.FirstPageDataObject;
+                PageEventHandlingType.NotHandledByAplication;
             args.PageDialog.PreviewEventHandling = 
-                PageEventHandlingType.FirstPageDataObject;
+                PageEventHandlingType.NotHandledByAplication;
             return result;
         }
 

@@ -231,7 +231,7 @@ namespace Torvolio.CaltaRa.Elements {
                         break;
                     }
                 // If the data changed, the geometry and the visualization object are rebuilt
-                case DialogChangeReason.NonVisualParamChanged: {
+                case DialogChangeReason.Data: {
                         ConstructSolidGeometry();
                         visualizationObject = CreateVisualizationObject();
                         break;
@@ -366,7 +366,7 @@ namespace Torvolio.CaltaRa.Elements {
             IList erg = this.AddDialogPages(args);
 
             // Needed for wall intersection works! Leave it!
-            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.FullNotify;
             return erg;
         }
 

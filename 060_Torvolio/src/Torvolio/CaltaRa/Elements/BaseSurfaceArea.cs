@@ -295,12 +295,12 @@ namespace Torvolio.CaltaRa.Elements
             {
                 switch (eventArgs.EventArgs.Reason)
                 {
-                    case DialogChangeReason.VisualParamChanged:
+                    case DialogChangeReason.AppearanceChanged:
                         this.ConstructSolidGeometry();
                         this.visualizationObject = this.CreateVisualizationObject();
                         break;
 
-                    case DialogChangeReason.NonVisualParamChanged:
+                    case DialogChangeReason.ValueChanged:
                         this.UpdateVisualizationObject();
                         break;
                 }
@@ -394,7 +394,7 @@ namespace Torvolio.CaltaRa.Elements
             }
             args.PageDialog.Text = ResourceHelper.GetString("strBaseSurfaceTitle");
             IList list = this.AddDialogPages(args);
-            args.PageDialog.DataEventHandling = PageEventHandlingType.AllPages | PageEventHandlingType.AllPages;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.UpdateEveryValueChange | PageEventHandlingType.ApplyOnForceCloseWindow;
             return list;
         }
 

@@ -276,22 +276,22 @@ namespace Torvolio.CaltaRa.Materials
             // numTemperatureStrainRatio
             // 
             this.numTemperatureStrainRatio.BackColor = System.Drawing.Color.Transparent;
-            this.numTemperatureStrainRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numTemperatureStrainRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numTemperatureStrainRatio.LabelWidth = 48;
             resources.ApplyResources(this.numTemperatureStrainRatio, "numTemperatureStrainRatio");
             this.numTemperatureStrainRatio.MaxValue = 100000D;
             this.numTemperatureStrainRatio.Name = "numTemperatureStrainRatio";
-            this.numTemperatureStrainRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numTemperatureStrainRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.FloatingPort;
             // 
             // numPoissonRatio
             // 
             this.numPoissonRatio.BackColor = System.Drawing.Color.Transparent;
-            this.numPoissonRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numPoissonRatio.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numPoissonRatio.LabelWidth = 48;
             resources.ApplyResources(this.numPoissonRatio, "numPoissonRatio");
             this.numPoissonRatio.MaxValue = 100000D;
             this.numPoissonRatio.Name = "numPoissonRatio";
-            this.numPoissonRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+            this.numPoissonRatio.ValueType = Torvolio.CyGUI.Controls.NumericValueType.FloatingPort;
             // 
             // lblShearModulus
             // 
@@ -381,7 +381,7 @@ namespace Torvolio.CaltaRa.Materials
             // numDiffusionResistanceMax
             // 
             this.numDiffusionResistanceMax.BackColor = System.Drawing.Color.Transparent;
-            this.numDiffusionResistanceMax.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numDiffusionResistanceMax.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numDiffusionResistanceMax.LabelWidth = 48;
             resources.ApplyResources(this.numDiffusionResistanceMax, "numDiffusionResistanceMax");
             this.numDiffusionResistanceMax.MaxValue = 100000D;
@@ -390,7 +390,7 @@ namespace Torvolio.CaltaRa.Materials
             // numDiffusionResistanceMin
             // 
             this.numDiffusionResistanceMin.BackColor = System.Drawing.Color.Transparent;
-            this.numDiffusionResistanceMin.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Default;
+            this.numDiffusionResistanceMin.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Inner;
             this.numDiffusionResistanceMin.LabelWidth = 48;
             resources.ApplyResources(this.numDiffusionResistanceMin, "numDiffusionResistanceMin");
             this.numDiffusionResistanceMin.MaxValue = 100000D;
@@ -403,7 +403,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numSpecificThermalCapacity, "numSpecificThermalCapacity");
             this.numSpecificThermalCapacity.MaxValue = 100000D;
             this.numSpecificThermalCapacity.Name = "numSpecificThermalCapacity";
-            this.numSpecificThermalCapacity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.ThermalCapacity;
+            this.numSpecificThermalCapacity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.SpecificHeat;
             // 
             // edtToken
             // 
@@ -436,7 +436,7 @@ namespace Torvolio.CaltaRa.Materials
             resources.ApplyResources(this.numWeightDensity, "numWeightDensity");
             this.numWeightDensity.MaxValue = 100000D;
             this.numWeightDensity.Name = "numWeightDensity";
-            this.numWeightDensity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.WeightDensity;
+            this.numWeightDensity.ValueType = Torvolio.CyGUI.Controls.NumericValueType.DynamicViscosity;
             // 
             // lblWeightDensity
             // 

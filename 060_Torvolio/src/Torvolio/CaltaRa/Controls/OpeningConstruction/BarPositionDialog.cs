@@ -46,7 +46,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		/// <summary>
 		/// Initializes a new instance of the <see cref="BarPositionDialog" /> class.
 		/// </summary>
-		public BarPositionDialog(bool horizontal) : base(DialogCreateFlags.None)
+		public BarPositionDialog(bool horizontal) : base(DialogCreateFlags.AutoAdjustDialogSize)
 		{
 			//
 			// Required for Windows Form Designer support
@@ -345,7 +345,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 			this.numValue.MaxValue = 1D;
 			this.numValue.Name = "numValue";
 			this.numValue.Value = 0.5D;
-			this.numValue.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Common;
+			this.numValue.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Double;
 			// 
 			// lblValue
 			// 

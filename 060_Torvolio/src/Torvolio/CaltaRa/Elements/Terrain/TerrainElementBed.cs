@@ -164,12 +164,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       switch (eventArgs.EventArgs.Reason)
       {
         // Material-only changes refresh the visualization without rebuilding geometry.
-        case DialogChangeReason.MaterialChanged:
+        case DialogChangeReason.ApplyMaterialDeltas:
           {
             UpdateVisualizationObject();
             break;
           }
-        case DialogChangeReason.ApplyData:
+        case DialogChangeReason.ApplyProperties:
           ConstructSolidGeometry();
           visualizationObject = CreateVisualizationObject();
           break;
@@ -182,7 +182,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     /// <param name="nameCase">Determines the wanted case style. Default = CamelCase.</param>
     public override string GetTypeName(TypeNameCase nameCase)
     {
-      if (nameCase == TypeNameCase.Singular)
+      if (nameCase == TypeNameCase.CamelCase)
         return ResourceHelper.GetString("strTerrainElementBed");
       else
         return base.GetTypeName(nameCase);

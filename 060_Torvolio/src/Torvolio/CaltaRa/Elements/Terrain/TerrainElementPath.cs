@@ -120,12 +120,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             }
             switch (eventArgs.EventArgs.Reason)
             {
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.LineVisibility:
                     UpdateVisualizationObject();
                     break;
                 // For dialog data changes the outline is rebuilt but not transformed, unlike the
                 // branch for null event data.
-                case DialogChangeReason.ApplyData:
+                case DialogChangeReason.Data:
                     {
                         ConstructSolidGeometry();
                         visualizationObject = CreateVisualizationObject();
@@ -188,7 +188,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// <returns>A human readable name of the type of the element.</returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Singular)
+            if (nameCase == TypeNameCase.CamelCase)
             {
                 return ResourceHelper.GetString("strTerrainElementPath");
             }

@@ -143,15 +143,15 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 			switch( eventArgs.EventArgs.Reason)
 			{
-				case DialogChangeReason.FinishingDialog:
+				case DialogChangeReason.CancelDialog:
 					break;
 
 				// Temporary edits refresh only the visualization, not the vertex grid.
-				case DialogChangeReason.VisualParamChanged:
+				case DialogChangeReason.TempDataApplied:
 					UpdateVisualizationObject();
 					break;
 
-				case DialogChangeReason.ApplyData:
+				case DialogChangeReason.DataApplied:
 					ConstructSolidGeometry();
 					visualizationObject = CreateVisualizationObject();
 					break;
@@ -170,7 +170,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public override string GetTypeName( TypeNameCase nameCase)
 		{
-			if( nameCase == TypeNameCase.Singular)
+			if( nameCase == TypeNameCase.UpperCase)
 				return( ResourceHelper.GetString( "strTerrainFormBank"));
 
 			return( base.GetTypeName( nameCase));
@@ -184,7 +184,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			args.PageDialog.Text = ResourceHelper.GetString( "strTerrainDlgTitle");
 
 			System.Collections.IList pages = AddDialogPages( args);
-			args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+			args.PageDialog.DataEventHandling = PageEventHandlingType.Exclusive;
 
 			return( pages);
 		}

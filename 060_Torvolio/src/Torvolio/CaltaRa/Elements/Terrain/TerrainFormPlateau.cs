@@ -122,12 +122,12 @@ namespace Torvolio.CaltaRa.Elements.Terrain
       {
         switch (eventArgs.EventArgs.Reason)
         {
-          case DialogChangeReason.ApplyData:
+          case DialogChangeReason.ValueChange:
             ConstructSolidGeometry();
             this.visualizationObject = this.CreateVisualizationObject();
             break;
 
-          case DialogChangeReason.VisualParamChanged:
+          case DialogChangeReason.Refresh:
             this.UpdateVisualizationObject();
             break;
         }
@@ -147,7 +147,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
     //------------------------------------------------------------------------
     public override string GetTypeName(TypeNameCase nameCase)
     {
-      if (nameCase == TypeNameCase.Singular)
+      if (nameCase == TypeNameCase.Undefined)
         return ResourceHelper.GetString("strTerrainFormPlateau");
 
       return base.GetTypeName(nameCase);

@@ -148,11 +148,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
             {
                 // A state change only refreshes the existing visualization and leaves the height
                 // grid untouched.
-                case DialogChangeReason.VisualParamChanged:
+                case DialogChangeReason.StateChanged:
                     this.UpdateVisualizationObject();
                     return;
 
-                case DialogChangeReason.ApplyData:
+                case DialogChangeReason.DataValueChanged:
                     ConstructSolidGeometry();
                     this.visualizationObject = this.CreateVisualizationObject();
                     break;
@@ -166,7 +166,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
         /// <returns>A name determining the type of this object.</returns>
         public override string GetTypeName(TypeNameCase nameCase)
         {
-            if (nameCase == TypeNameCase.Singular)
+            if (nameCase == TypeNameCase.LocalizedUserName)
                 return ResourceHelper.GetString("strTerrainFormSlope");
             else
                 return base.GetTypeName(nameCase);
@@ -187,7 +187,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
                 return null;
             args.PageDialog.Text = ResourceHelper.GetString("strTerrainDlgTitle");
             IList pages = AddDialogPages(args);
-            args.PageDialog.DataEventHandling = PageEventHandlingType.FirstPageDataObject;
+            args.PageDialog.DataEventHandling = PageEventHandlingType.Custom;
             return pages;
         }
 

@@ -116,10 +116,10 @@ namespace Torvolio.CaltaRa.Elements.Wall
             // edtLength
             // 
             this.edtLength.BackColor = System.Drawing.Color.Transparent;
-            this.edtLength.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Always;
+            this.edtLength.LabelVisibility = Torvolio.CyGUI.Controls.LabelVisibility.Label;
             resources.ApplyResources(this.edtLength, "edtLength");
             this.edtLength.Name = "edtLength";
-            this.edtLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Length;
+            this.edtLength.ValueType = Torvolio.CyGUI.Controls.NumericValueType.Distance;
             this.edtLength.ValueChanging += new System.EventHandler(this.edtLength_ValueChanging);
             this.edtLength.ValueChanged += new System.EventHandler(this.edtLength_ValueChanged);
             // 
