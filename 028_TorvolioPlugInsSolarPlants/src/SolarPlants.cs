@@ -1550,7 +1550,7 @@ namespace Torvolio.PlugIns.SolarPlants
 
             BaseSolarData baseSolarAreaData = new BaseSolarData(document, propList);
 
-            document.InsertInternally(baseSolarAreaData, Document.UndoMode.CreateItem);
+            document.InsertInternally(baseSolarAreaData, Document.UndoMode.AddUndo);
 
             return baseSolarAreaData;
         }
@@ -1589,7 +1589,7 @@ namespace Torvolio.PlugIns.SolarPlants
             BaseSolarData baseSolarAreaData = RetrieveSolarPlant(document);
             if (baseSolarAreaData != null)
             {
-                document.Remove(baseSolarAreaData, Document.UndoMode.CreateItem);
+                document.Remove(baseSolarAreaData, Document.UndoMode.AddUndo);
             }
         }
 

@@ -913,7 +913,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 								document.DocUndoManager.AddElement(baseWall);
 								// Each object is added to the open undo entry first and inserted
 								// with DontUndo, so the whole import undoes as one step.
-								document.Insert(baseWall, activeFoil, Document.UndoMode.None);
+								document.Insert(baseWall, activeFoil, Document.UndoMode.DontUndo);
 							}
 						}
 					}
@@ -926,7 +926,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						AECEvents.FireOnInsertBaseObject(baseRoofShape, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofShape.ConstructSolidGeometryEx(true, true);
 						document.DocUndoManager.AddElement(baseRoofShape);
-						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.None);
+						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.DontUndo);
 					}
 					BaseRoofMergeGroup baseRoofMergeGroup = xmlroofImport.RoofObject as BaseRoofMergeGroup;
 					if (baseRoofMergeGroup != null)
@@ -935,7 +935,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						AECEvents.FireOnInsertBaseObject(baseRoofMergeGroup, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofMergeGroup.ConstructSolidGeometryEx(true);
 						document.DocUndoManager.AddElement(baseRoofMergeGroup);
-						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.None);
+						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.DontUndo);
 					}
 				}
 			}

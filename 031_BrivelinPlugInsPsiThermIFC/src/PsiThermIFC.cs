@@ -526,7 +526,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
                         GuideType.Horizontal, GuideLineExtensionType.Tangent,
                         guideLineType, guideProps, pt1, pt2);
                     defaultElement.ParentDocument.Insert(newBphGuide, defaultElement.ParentFoil,
-                        Document.UndoMode.None);
+                        Document.UndoMode.DontRecord);
                 }
             }
 

@@ -282,7 +282,7 @@ namespace Torvolio.CyCore
 				}
 
 				baseObject.FinalizeInsert(true);
-				if (undoMode == Document.UndoMode.CreateItem && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
+				if (Document.CreatesItem(undoMode) && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
 				{
 					this.Document.DocUndoManager.AddElement(baseObject);
 				}
@@ -297,7 +297,7 @@ namespace Torvolio.CyCore
 		{
 			// The objects of this foil go into the document's open undo entry (deleted), as they do
 			// for a transformation.
-			if (undoMode == Document.UndoMode.CreateItem && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
+			if (Document.CreatesItem(undoMode) && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
 			{
 				foreach (IBaseObject item in objects)
 				{
@@ -334,7 +334,7 @@ namespace Torvolio.CyCore
 		{
 			// The objects of this foil go into the document's open undo entry (moved, rotated,
 			// mirrored...), which keeps them by guid; the entry's data holds the change itself.
-			if (undoMode == Document.UndoMode.CreateItem && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
+			if (Document.CreatesItem(undoMode) && this.Document != null && this.Document.DocUndoManager.CurrentEntry != null)
 			{
 				foreach (IBaseObject item in objects)
 				{

@@ -2395,7 +2395,7 @@ namespace Torvolio.CyCore
 					}
 
 				// a single undo entry if wanted
-				if (undoMode == UndoMode.CreateItem)
+				if (CreatesItem(undoMode))
 					{
 					bool newlyOpenedEntry = this.docUndoManager.OpenEntry(UndoManager.UndoType.GroupObjects, ResourceHelper.GetString("CyCore.GroupObjects.UndoText"));
 					}
@@ -2408,7 +2408,7 @@ namespace Torvolio.CyCore
 					this.SelectObject(newGroup, true);
 					}
 
-				if (undoMode == UndoMode.CreateItem)
+				if (CreatesItem(undoMode))
 					{
 					this.docUndoManager.CloseEntry();
 					}
@@ -2587,7 +2587,7 @@ namespace Torvolio.CyCore
 
 				// The object joins the undo entry only if one is already open. CreateItem never
 				// opens an entry itself.
-				if (undoMode == UndoMode.CreateItem)
+				if (CreatesItem(undoMode))
 					{
 					if (this.docUndoManager.CurrentEntry != null)
 						{
@@ -2695,7 +2695,7 @@ namespace Torvolio.CyCore
 						{
 						baseObject.FinalizeInsert();
 
-						if (undoMode == UndoMode.CreateItem)
+						if (CreatesItem(undoMode))
 						{
 						if (this.docUndoManager.CurrentEntry != null)
 							{
@@ -2817,7 +2817,7 @@ namespace Torvolio.CyCore
 				// increase performance: dont let base object set ViewMan individually
 				viewMan.InsertRepresentation(baseObject);
 
-				if (undoMode == UndoMode.CreateItem)
+				if (CreatesItem(undoMode))
 					{
 					if (this.docUndoManager.CurrentEntry != null)
 						{
@@ -2914,7 +2914,7 @@ namespace Torvolio.CyCore
 
 					baseObject.FinalizeInsert();
 
-					if (undoMode == UndoMode.CreateItem)
+					if (CreatesItem(undoMode))
 					{
 					if (this.docUndoManager.CurrentEntry != null)
 						{
@@ -2997,7 +2997,7 @@ namespace Torvolio.CyCore
 				this.RemoveTheObject(baseObject);
 
 				// As with Insert, the object is only added to an undo entry that is already open.
-				if (undoMode == UndoMode.CreateItem)
+				if (CreatesItem(undoMode))
 					{
 					if (this.DocUndoManager.CurrentEntry != null)
 						{
@@ -3083,7 +3083,7 @@ namespace Torvolio.CyCore
 					}
 					}
 
-				if (undoMode == Document.UndoMode.CreateItem)
+				if (CreatesItem(undoMode))
 					{
 					bool newlyOpenedEntry = docUndoManager.OpenEntry(undoType, undoText);
 					}
@@ -3115,7 +3115,7 @@ namespace Torvolio.CyCore
 					f.FinalizeRemove(baseObjectList, res);
 					}
 
-				if (undoMode == Document.UndoMode.CreateItem)
+				if (CreatesItem(undoMode))
 					{
 					this.docUndoManager.CloseEntry();
 					}
@@ -5221,6 +5221,34 @@ namespace Torvolio.CyCore
 			NoPermission,
 			ActivateNoUndo,
 			NoUndo,
+			// named by the callers that insert, remove or update objects
+			Action, Add, AddElement, AddToEntry, AddToInternalEntry, AddToParent, AddToUndo, AddUndo, CONTINUE_UNDO,
+			CanNotUndo, CreateUndoEntry, CreateUndoRedoElement, DirectExecute, Disabled, DoesNotProduceUndo,
+			DontRecord, DontRecordUndo, DontUndo, IgnoreUndo, InsertObject, KeepUndo, ModifyDocument, NONE, Normal,
+			NotAppendToCurrent, Previous, Record, Redo, RemoveAllUndoStructure, SelfUndo, Silent, Undo, UndoAndRedo,
+			UndoEnabled, UndoImpossible, UseParentUndoEntry, With, WithUndo, Without, addElement, addUndoRedoEntry,
+			doNotAddUndoRedoEntries, dontUndo, eDisableUndo, eNoUndo, escape, undoable,
+			}
+
+		/// <summary>
+		/// Whether objects inserted, removed or changed under this mode go into the undo: CreateItem and the
+		/// names under which the callers ask for an undo entry (the others record nothing).
+		/// </summary>
+		public static bool CreatesItem(UndoMode undoMode)
+			{
+			switch (undoMode)
+				{
+				case UndoMode.CreateItem: case UndoMode.Add: case UndoMode.AddElement: case UndoMode.AddToEntry:
+				case UndoMode.AddToInternalEntry: case UndoMode.AddToParent: case UndoMode.AddToUndo: case UndoMode.AddUndo:
+				case UndoMode.CONTINUE_UNDO: case UndoMode.CreateUndoEntry: case UndoMode.CreateUndoRedoElement:
+				case UndoMode.InsertObject: case UndoMode.KeepUndo: case UndoMode.ModifyDocument: case UndoMode.Normal:
+				case UndoMode.Record: case UndoMode.Redo: case UndoMode.SelfUndo: case UndoMode.Undo: case UndoMode.UndoAndRedo:
+				case UndoMode.UndoEnabled: case UndoMode.UseParentUndoEntry: case UndoMode.With: case UndoMode.WithUndo:
+				case UndoMode.addElement: case UndoMode.addUndoRedoEntry: case UndoMode.undoable:
+					return true;
+				default:
+					return false;
+				}
 			}
 		#endregion
 

@@ -513,7 +513,7 @@ namespace Torvolio.PlugIns.PlanComposition
 			BPlanChild2D child = new BPlanChild2D(document, childViewMan, tvm, p1,p2, viewPortMin, viewPortMax, activeFoil);
 
 			// add child to document
-			document.InsertExclusively(child,tvm,Document.UndoMode.None);
+			document.InsertExclusively(child,tvm,Document.UndoMode.DontRecord);
 
 			return child;
 		}
@@ -617,7 +617,7 @@ namespace Torvolio.PlugIns.PlanComposition
 
                         // delete plan child
                         activeView.Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed,ResourceHelper.GetString("strUndoPlanChildDelete"));
-                        activeView.Document.Remove(planChild, Document.UndoMode.CreateItem);
+                        activeView.Document.Remove(planChild, Document.UndoMode.Record);
                         activeView.Document.DocUndoManager.CloseEntry();
                     }
                 }

@@ -168,7 +168,7 @@ Partial Public Class Form_Waermebruecke_bauen
         pr.Angle = 0
         pr.Text = Text
         bt = New BText(detail.ParentDocument, detail.ParentView, True, pos3, pr) ' Objekt erzeugen
-        detail.ParentDocument.Insert(bt, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(bt, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
 
     End Sub
     Private Sub Text_einfuegen(ByVal detail As IPsiDetailElement, ByVal Position As Vector2, ByVal Text As String, ByVal Ausrichtung As HAlignment)
@@ -185,7 +185,7 @@ Partial Public Class Form_Waermebruecke_bauen
         pr.Angle = 0
         pr.Text = Text
         bt = New BText(detail.ParentDocument, detail.ParentView, True, pos3, pr) ' Objekt erzeugen
-        detail.ParentDocument.Insert(bt, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(bt, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
 
     End Sub
     Private Sub Text_einfuegen(ByVal detail As IPsiDetailElement, ByVal Position As Vector2, ByVal Text As String, ByVal Winkel As Double, ByVal VAlign As VAlignment, ByVal HAlign As HAlignment)
@@ -201,7 +201,7 @@ Partial Public Class Form_Waermebruecke_bauen
         pr.Angle = Winkel
         pr.Text = Text
         bt = New BText(detail.ParentDocument, detail.ParentView, True, pos3, pr) ' Objekt erzeugen
-        detail.ParentDocument.Insert(bt, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(bt, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
 
     End Sub
 
@@ -215,7 +215,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim AP As New Vector3(Anfangspunkt.X, Anfangspunkt.Y, 0)
         Dim EP As New Vector3(Endpunkt.X, Endpunkt.Y, 0)
         bl = New BaseLine(detail.ParentDocument, True, AP, EP, pr)
-        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
     End Sub
     Private Sub Fahne_einfuegen(ByVal detail As IPsiDetailElement, ByVal Anfangspunkt As Vector2, ByVal Endpunkt As Vector2, ByVal Text As String, ByVal Ausrichtung As String)
         Dim pr As Line2DProperties
@@ -227,7 +227,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim AP As New Vector3(Anfangspunkt.X, Anfangspunkt.Y, 0)
         Dim EP As New Vector3(Endpunkt.X, Endpunkt.Y, 0)
         bl = New BaseLine(detail.ParentDocument, True, AP, EP, pr)
-        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
         Dim Text_Punkt As Vector2
         ' Any other code leaves Text_Punkt unset. Every code places the text left-aligned and
         ' bottom-aligned near Endpunkt.
@@ -278,7 +278,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
         bl = New BaseLine(detail.ParentDocument, True, AP, EP, pr2)
 
-        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
 
     End Sub
     ''' <summary>
@@ -306,7 +306,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Each edge is passed as a line, so the order of each point pair defines that edge's
         ' direction.
         bl = New BaseInsulationlineTrapez(detail.ParentDocument, True, line1, line2, pr2)
-        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(bl, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
 
     End Sub
 
@@ -330,7 +330,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim AP As New Vector3(Anfangspunkt.X, Anfangspunkt.Y, 0)
         Dim EP As New Vector3(Endpunkt.X, Endpunkt.Y, 0)
         Dim mse_neu As New BMeasure(detail.ParentDocument, True, AP, EP, Abstand, False, MeasureType.[Single], pr)
-        detail.ParentDocument.Insert(mse_neu, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(mse_neu, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
     End Sub
     Private Sub Masskette_einfuegen(ByVal detail As IPsiDetailElement, ByVal Anfangspunkt As Vector2, ByVal Endpunkt As Vector2, ByVal Abstand As Double, ByVal Zusatztext As String)
         Dim pr As MeasureProperties
@@ -346,7 +346,7 @@ Partial Public Class Form_Waermebruecke_bauen
         Dim AP As New Vector3(Anfangspunkt.X, Anfangspunkt.Y, 0)
         Dim EP As New Vector3(Endpunkt.X, Endpunkt.Y, 0)
         Dim mse_neu As New BMeasure(detail.ParentDocument, True, AP, EP, Abstand, False, MeasureType.[Single], pr)
-        detail.ParentDocument.Insert(mse_neu, detail.ParentFoil, UndoMode.CreateItem) ' Objekt einfügen
+        detail.ParentDocument.Insert(mse_neu, detail.ParentFoil, UndoMode.InsertObject) ' Objekt einfügen
         Dim line As New Torvolio.CyMath.Geo3D.Line3(AP, EP)
         Dim laenge As Double = line.Length
         ' line.Angle is turned into degrees for Punkt_Polar. The text itself gets the

@@ -120,7 +120,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
           // A failed insert drops its undo entry and the half-inserted element so no broken bearer
           // stays; in sequenced mode the next bearer starts at this end point.
           document.DocUndoManager.RemoveOneEntry();
-          document.Remove(baseBearer, Document.UndoMode.None);
+          document.Remove(baseBearer, Document.UndoMode.NoUndo);
           if (theCursorType == WallTool.CursorType.TwoPointsSequenced)
           {
             Count = 1;

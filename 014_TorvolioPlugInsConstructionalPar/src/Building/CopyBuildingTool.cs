@@ -259,7 +259,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				BBuilding bBuilding = settings.NewProject ? environment.CurrentBuilding : new BBuilding(settings.TargetDoc, environment);
 				if (!settings.NewProject)
 				{
-					settings.TargetDoc.Insert(bBuilding, environment.Foil, Document.UndoMode.None);
+					settings.TargetDoc.Insert(bBuilding, environment.Foil, Document.UndoMode.eNoUndo);
 					environment.AddBuilding(bBuilding);
 				}
 				Dictionary<BaseObject, Guid> dictionary = new Dictionary<BaseObject, Guid>();

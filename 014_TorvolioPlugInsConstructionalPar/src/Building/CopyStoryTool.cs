@@ -381,7 +381,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 if(!settings.ChangeProject || (settings.ChangeProject && settings.NewBuilding))
                 {
                     building = new BBuilding(document, @env);
-                    document.Insert(building, @env.Foil, Document.UndoMode.None);
+                    document.Insert(building, @env.Foil, Document.UndoMode.CanNotUndo);
 
                     @env.AddBuilding(building);
                     @env.CurrentBuilding = building;

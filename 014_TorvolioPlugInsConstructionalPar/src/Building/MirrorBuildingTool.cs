@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 this.document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
                 var environment = AECManager.GetEnvironment(this.document);
                 BBuilding newBuilding = new BBuilding(this.document, environment);
-                this.document.Insert(newBuilding, environment.Foil, Document.UndoMode.CreateItem);
+                this.document.Insert(newBuilding, environment.Foil, Document.UndoMode.UndoEnabled);
                 environment.AddBuilding(newBuilding);
 
                 Dictionary<BaseObject, Guid> changes = new Dictionary<BaseObject, Guid>();
@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     newStoryProperties.Parent = newBuilding;
                     var newStory = new BStory(this.document, newBuilding, newStoryProperties, newStoryProperties.Level, false);
                     newBuilding.AddStory(newStory);
-                    this.document.Insert(newStory, newBuilding.Foil, Document.UndoMode.None);
+                    this.document.Insert(newStory, newBuilding.Foil, Document.UndoMode.NoUndo);
 
                     foreach (var foilObject in originalStory.Foils.BaseObjectList)
                     {
@@ -267,13 +267,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         // Snapshot of the foil contents taken before inserting the foil, so
                         // measurement lines added afterwards are not iterated.
                         var objectCollection = new BaseObjectCollList(newFoil.BaseObjectList);
-                        this.document.Insert(newFoil, null, Document.UndoMode.None);
+                        this.document.Insert(newFoil, null, Document.UndoMode.NoUndo);
                         foreach (var newFoilObject in objectCollection)
                         {
                             var measurement = newFoilObject as BMeasure;
                             if (measurement != null)
                             {
-                                measurement.InsertLines(Document.UndoMode.None);
+                                measurement.InsertLines(Document.UndoMode.NoUndo);
                             }
                         }
                     }
@@ -325,9 +325,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     {
                         // Measurement lines are removed and rebuilt so they follow the mirrored
                         // geometry.
-                        measurement.RemoveLines(Document.UndoMode.None);
+                        measurement.RemoveLines(Document.UndoMode.NoUndo);
                         measurement.CreateLines(null);
-                        measurement.InsertLines(Document.UndoMode.None);
+                        measurement.InsertLines(Document.UndoMode.NoUndo);
                     }
 
                     var opening = newObject as BaseOpening;

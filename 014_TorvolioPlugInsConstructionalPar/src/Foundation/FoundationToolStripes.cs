@@ -151,7 +151,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         {
           // Something fails during insertion, so we need to undo whatever has been done
           document.DocUndoManager.RemoveOneEntry();
-          document.Remove(wall, Document.UndoMode.CreateItem);
+          document.Remove(wall, Document.UndoMode.CONTINUE_UNDO);
           if (theCursorType == CursorType.TwoPointsSequenced)
           {
             // reset the last point

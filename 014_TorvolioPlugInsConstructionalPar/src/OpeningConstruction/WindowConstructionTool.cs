@@ -303,7 +303,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
                 // The whole placement is recorded as one undo entry, so the insert itself uses
                 // NoUndo to avoid a second, nested entry.
-                document.Insert(window, foil, Document.UndoMode.None);
+                document.Insert(window, foil, Document.UndoMode.NoUndo);
                 InsertionWall.AddChildElement(window, false);
                 if (sillText != null)
                 {

@@ -337,7 +337,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     }
                 }
 
-                document.Insert(win,this.foil, Document.UndoMode.CreateItem);
+                document.Insert(win,this.foil, Document.UndoMode.undoable);
                 InsertionWall.AddChildElement(win, false);
 
                 if (blockText != null)

@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // and put back so its display matches the new geometry.
                 if (numericRefinish)
                 {
-                    document.Insert(wall, foil, Document.UndoMode.None);
+                    document.Insert(wall, foil, Document.UndoMode.NoUndo);
 
                     BaseObjectCollList sj = new BaseObjectCollList();
                     Torvolio.CaltaRa.Elements.Wall.WallIntersector.AddOneWall(wall, this.foil, IntersectionMode.Fillet, true, false, sj);
@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if (wall != null && this.document.FindBaseObjectByGuid(wall.ObjectGuid) != null)
                 {
                     document.DocUndoManager.RemoveOneEntry();
-                    document.Remove(wall, Document.UndoMode.None);
+                    document.Remove(wall, Document.UndoMode.NoUndo);
                     // In sequenced two-point input the failed end point becomes the new start, so
                     // the user continues from the point just picked instead of restarting.
                     if (theCursorType == CursorType.TwoPointsSequenced)

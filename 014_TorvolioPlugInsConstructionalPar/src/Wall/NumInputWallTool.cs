@@ -427,7 +427,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
                     // The walls are removed directly, without undo, then reset and inserted under
                     // this tool's undo text. This makes the whole chain a single undo step.
-                    document.Remove(list, Torvolio.CyCore.Document.UndoMode.None);
+                    document.Remove(list, Torvolio.CyCore.Document.UndoMode.DirectExecute);
 
                     foreach (IBaseObject obj in list)
                         ((Torvolio.CaltaRa.Elements.BaseWall)obj).Reset();

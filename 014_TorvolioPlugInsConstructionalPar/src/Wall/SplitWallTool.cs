@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // Removal is an enclosed entry, and the insertions form a standard entry.
                 document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, ResourceHelper.GetString("strSplitWallUndo01"), null, false);
                 CurrentWall.TransparentVisualization = false;
-                document.Remove(CurrentWall, CyCore.Document.UndoMode.CreateItem);
+                document.Remove(CurrentWall, CyCore.Document.UndoMode.Undo);
                 document.DocUndoManager.CloseEntry();
                 #endregion
                 #region Create new walls
@@ -80,8 +80,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 lastWall.CenterLine.p1.CopyValuesFrom(perPoint);
                 lastWall.Transformation.Reset();
                 lastWall.Transformation.MoveTo(lastWall.CenterLine.p1);
-                document.Insert(newWall, foil, CyCore.Document.UndoMode.CreateItem);
-                document.Insert(lastWall, foil, CyCore.Document.UndoMode.CreateItem);
+                document.Insert(newWall, foil, CyCore.Document.UndoMode.Undo);
+                document.Insert(lastWall, foil, CyCore.Document.UndoMode.Undo);
                 //Move child elements like doors and windows to new walls
                 foreach (IAECElement child in children)
                 {
@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         newWall.AddChildElement(childElem, false);
                     else
                         lastWall.AddChildElement(childElem, false);
-                    document.Insert(childElem, foil, CyCore.Document.UndoMode.CreateItem);
+                    document.Insert(childElem, foil, CyCore.Document.UndoMode.Undo);
                 }
                 document.DocUndoManager.CloseEntry();
                 #endregion

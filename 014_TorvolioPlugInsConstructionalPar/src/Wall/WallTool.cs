@@ -583,7 +583,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// the change shows.
 				if (this.numericRefinish)
 				{
-                    document.Insert(baseWall, foilNode, Document.UndoMode.None);
+                    document.Insert(baseWall, foilNode, Document.UndoMode.NONE);
 					BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
 					WallIntersector.AddOneWall(baseWall, foil, IntersectionMode.Never, true, false, baseObjectCollList);
 					foreach (IBaseObject current in baseObjectCollList)
@@ -613,7 +613,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if ((baseWall != null) && (document.FindBaseObjectByGuid(baseWall.ObjectGuid) != null))
                 {
                     document.DocUndoManager.RemoveOneEntry();
-                    document.Remove(baseWall, Document.UndoMode.None);
+                    document.Remove(baseWall, Document.UndoMode.NONE);
                     if (this.theCursorType == WallTool.CursorType.TwoPointsSequenced)
                     {
                         count = 1;
@@ -761,7 +761,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				this.finishResult = Tool.Result.Done;
 				foreach (BaseWall baseWall in this.walls)
 				{
-					this.document.Remove(baseWall, Document.UndoMode.None);
+					this.document.Remove(baseWall, Document.UndoMode.NONE);
 				}
 				Form viewForm = this.currentViewMap.View as Form;
 				if (viewForm != null)

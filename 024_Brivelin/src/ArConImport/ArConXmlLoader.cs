@@ -214,7 +214,7 @@ namespace ArConImport {
 
 			if(buildingLevel > 0) {
 				//insert building first
-				document.Insert(bldg, environment.Foil, Document.UndoMode.None,
+				document.Insert(bldg, environment.Foil, Document.UndoMode.DontRecordUndo,
 					false, false);
 			}
 
@@ -223,16 +223,16 @@ namespace ArConImport {
 			// itself.
 			for(int i = (buildingLevel == 0 ? 1 : 0); i < bldg.Stories.Count; i++) {
 				BStory story = bldg.Stories[i];
-				document.Insert(story.CurrentFoil, null, Document.UndoMode.None,
+				document.Insert(story.CurrentFoil, null, Document.UndoMode.DontRecordUndo,
 					false, false);
 
 				// Only the last storey is inserted with the final flag set to true, so that work
 				// the flag triggers runs once per building rather than once per storey.
 				if(i == (bldg.Stories.Count - 1)) {
-					document.Insert(story, bldg.Foil, Document.UndoMode.None,
+					document.Insert(story, bldg.Foil, Document.UndoMode.DontRecordUndo,
 						false, true);
 				} else {
-					document.Insert(story, bldg.Foil, Document.UndoMode.None,
+					document.Insert(story, bldg.Foil, Document.UndoMode.DontRecordUndo,
 						false, false);
 				}
 			}

@@ -243,10 +243,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         if (!flag)
         {
           object updateData = this.GetUpdateData(TreeMutationReason.Transformed);
-          this.UpdateTree(Document.UndoMode.None, updateData, false, true, false);
+          this.UpdateTree(Document.UndoMode.Previous, updateData, false, true, false);
         }
         else
-          this.UpdateBough((AECElement) this, Document.UndoMode.None);
+          this.UpdateBough((AECElement) this, Document.UndoMode.Previous);
       }
       else
         this.Rebuild(true);

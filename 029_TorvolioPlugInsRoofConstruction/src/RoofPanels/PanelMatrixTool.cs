@@ -421,7 +421,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 
                 // All panels from one click form a single undo step.
                 document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, undoText);
-                document.Insert(objects, InsertionRoofCrease.ParentRoofElement.Foil, Document.UndoMode.CreateItem);
+                document.Insert(objects, InsertionRoofCrease.ParentRoofElement.Foil, Document.UndoMode.AddToParent);
                 document.DocUndoManager.CloseEntry();
 
                 document.ViewManInsert(InsertionRoofCrease.ParentRoofElement);

@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                     if (obj != null)
                     {
                         document.DocUndoManager.RemoveOneEntry();
-                        document.Remove(obj as BaseObject, Document.UndoMode.None);
+                        document.Remove(obj as BaseObject, Document.UndoMode.Action);
                     }
                 }
             }

@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 					if (obj != null)
 					{
 						this.document.DocUndoManager.RemoveOneEntry();
-						this.document.Remove(obj as BaseObject, Document.UndoMode.None);
+						this.document.Remove(obj as BaseObject, Document.UndoMode.NotAppendToCurrent);
 					}
 				}
             }

@@ -644,7 +644,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				foreach (IBaseObject iObj in collSegments)
 				{
 					BaseObject bObj=iObj as BaseObject;
-					document.Remove (bObj, Document.UndoMode.CreateItem);
+					document.Remove (bObj, Document.UndoMode.Record);
 				}
 				document.DocUndoManager.CloseEntry ();
 

@@ -262,11 +262,11 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
             if (sourceObject.IsViewSpecific)
             {
-              document.InsertExclusively(bl, startViewMap, Document.UndoMode.CreateItem);
+              document.InsertExclusively(bl, startViewMap, Document.UndoMode.AddToInternalEntry);
             }
             else
             {
-              document.Insert(bl, foil, Document.UndoMode.CreateItem);
+              document.Insert(bl, foil, Document.UndoMode.AddToInternalEntry);
             }
 
             dist += options.Distance + (k + 1) * options.IncreaseDistance;
@@ -294,11 +294,11 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
               if (sourceObject.IsViewSpecific)
               {
-                document.InsertExclusively(bp, startViewMap, Document.UndoMode.CreateItem);
+                document.InsertExclusively(bp, startViewMap, Document.UndoMode.AddToInternalEntry);
               }
               else
               {
-                document.Insert(bp, foil, Document.UndoMode.CreateItem);
+                document.Insert(bp, foil, Document.UndoMode.AddToInternalEntry);
               }
             }
 

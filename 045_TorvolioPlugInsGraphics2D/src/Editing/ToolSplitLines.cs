@@ -427,7 +427,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 							clone.StartPoint.CopyValuesFrom(resultingInWC.p1);
 							clone.EndPoint.CopyValuesFrom(resultingInWC.p2);
 
-							document.Insert(clone, foil, Document.UndoMode.CreateItem);
+							document.Insert(clone, foil, Document.UndoMode.Add);
 						}
 
 						document.DocUndoManager.CloseEntry();
@@ -465,7 +465,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 							BasePoly clone = (BasePoly)(poly.Clone());
 							clone.Polygon.CopyValuesFrom(viewMan.ViewManCtoWC(new Poly3(polyList[i])));
 
-							document.Insert(clone, foil, Document.UndoMode.CreateItem);
+							document.Insert(clone, foil, Document.UndoMode.Add);
 						}
 
 						document.DocUndoManager.CloseEntry();

@@ -630,7 +630,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
                 (BasePoly)poly.Clone();
               bp.Polygon.CopyValuesFrom(clipViewMan.ViewManCtoWC(new Torvolio.CyMath.Geo3D.Poly3(newPolysWhileTrimming[i])));
 
-              document.Insert(bp, this.foil, Document.UndoMode.CreateItem);
+              document.Insert(bp, this.foil, Document.UndoMode.AddToInternalEntry);
             }
             document.DocUndoManager.CloseEntry();
           }

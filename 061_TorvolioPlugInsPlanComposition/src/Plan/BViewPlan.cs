@@ -174,7 +174,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 							// The child's view object is removed from the document before the
 							// child itself, and with NoUndo, so the removal leaves no undo
 							// entries.
-							bPlanChild.Document.Remove(bViewPlanChild, Document.UndoMode.None);
+							bPlanChild.Document.Remove(bViewPlanChild, Document.UndoMode.NoUndo);
 						}
 						bPlanChild.Remove();
 						RemoveBaseObject(bPlanChild);

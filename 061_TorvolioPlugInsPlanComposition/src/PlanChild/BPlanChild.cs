@@ -270,7 +270,7 @@ public abstract class BPlanChild : BaseObject
             {
                 // Removing the view foil is kept out of the undo history because the child's own
                 // undo entry rebuilds it on reinsertion.
-                Document.Remove(ViewPlanChild, Document.UndoMode.None);
+                Document.Remove(ViewPlanChild, Document.UndoMode.Disabled);
             }
         }
     }

@@ -239,18 +239,18 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, newText, null, false);
 
                 // Remove operand objects from document
-                document.Remove(firstOperand, Document.UndoMode.CreateItem);
+                document.Remove(firstOperand, Document.UndoMode.WithUndo);
 
                 foreach (BaseSolidConstruction item in otherOperands)
                 {
-                    document.Remove(item, Document.UndoMode.CreateItem);
+                    document.Remove(item, Document.UndoMode.WithUndo);
                 }
 
                 document.DocUndoManager.CloseEntry();
                 
                 // Insert operation result
                 document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, $"{undoText} ({stepText} 2//2)", null, false);
-                document.Insert(newOp, foil, Document.UndoMode.CreateItem);
+                document.Insert(newOp, foil, Document.UndoMode.WithUndo);
                 document.DocUndoManager.CloseEntry();
             }
             finally

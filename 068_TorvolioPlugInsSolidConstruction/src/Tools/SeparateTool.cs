@@ -168,11 +168,11 @@ public class SeparateTool : ToolChooseObject {
             doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoSubject1);
             // The original is removed before the parts are inserted, so the original and its parts
             // never exist in the document at the same time.
-            doc.Remove(subject, Document.UndoMode.CreateItem);
+            doc.Remove(subject, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
 
             doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", separateUndoText, separateStep));
-            doc.Insert(separatedObjects, foil, Document.UndoMode.CreateItem);
+            doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
         } finally {
             if (wasEnabled) {
@@ -241,11 +241,11 @@ public class SeparateTool : ToolChooseObject {
             string dissolveUndoText = ResourceHelper.GetString("strEditObjectsDissolve");
             string undoSubject1 = string.Format("{0} ({1} 1//2)", dissolveUndoText, dissolveStep);
             doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, undoSubject1);
-            doc.Remove(subject, Document.UndoMode.CreateItem);
+            doc.Remove(subject, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
 
             doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", dissolveUndoText, dissolveStep));
-            doc.Insert(separatedObjects, foil, Document.UndoMode.CreateItem);
+            doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
         } finally {
             if (wasEnabled) {

@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         // the tool's undo text.
         doc.DocUndoManager.OpenEntry (Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, zzArbeitsschrittUndo);
 
-        doc.Remove (grundKoerper, Torvolio.CyCore.Document.UndoMode.CreateItem);
+        doc.Remove (grundKoerper, Torvolio.CyCore.Document.UndoMode.UseParentUndoEntry);
 
         doc.DocUndoManager.CloseEntry ();
 
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
           string.Format ("{0} ({1} 2//2)", zzBezeichnungUndo, zzToolStep));
 
         // The new body goes on the original body's foil.
-        doc.Insert (sckKoerper, foil, Torvolio.CyCore.Document.UndoMode.CreateItem);
+        doc.Insert (sckKoerper, foil, Torvolio.CyCore.Document.UndoMode.UseParentUndoEntry);
         doc.DocUndoManager.CloseEntry ();
       }
       finally

@@ -104,9 +104,9 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 bool newEntry = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
 
                 if (startViewMap.ViewMan is ViewManTopView)
-                    document.Insert(obj, foil, Document.UndoMode.None);
+                    document.Insert(obj, foil, Document.UndoMode.dontUndo);
                 else
-                    document.InsertExclusively(obj, startViewMap, Document.UndoMode.None);
+                    document.InsertExclusively(obj, startViewMap, Document.UndoMode.dontUndo);
 
                 PsiDetailElement psiD = PsiDetailElement.Find(obj.Foil);
                 if (psiD != null)

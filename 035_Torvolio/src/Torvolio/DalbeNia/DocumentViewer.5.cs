@@ -230,7 +230,7 @@ namespace Torvolio.DalbeNia {
 					return;
 				}
 				e.Parent.Nodes.Remove(e);
-				environment.RemoveBuilding(building, Document.UndoMode.CreateItem);
+				environment.RemoveBuilding(building, Document.UndoMode.Undo);
 				RefreshDocumentNode(environment.Document);
 				return;
 			}
@@ -301,7 +301,7 @@ namespace Torvolio.DalbeNia {
 					if (parentNode.Nodes.Count == 1 && parentNode.Nodes[0].CheckedState == System.Windows.Forms.CheckState.Unchecked) {
 						parentNode.Nodes[0].CheckedState = System.Windows.Forms.CheckState.Checked;
 					}
-					story.RemoveFoil(foil, false, Document.UndoMode.CreateItem);
+					story.RemoveFoil(foil, false, Document.UndoMode.Undo);
 					story.Document.Remove(foil);
 					RefreshDocumentNode(story.Document);
 					return;

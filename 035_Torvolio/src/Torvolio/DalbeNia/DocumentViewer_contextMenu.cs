@@ -71,7 +71,7 @@ namespace Torvolio.DalbeNia
                     // BaseLevel, which may have been edited in the dialog.
                     global::Torvolio.CaltaRa.Model.BStory story = new global::Torvolio.CaltaRa.Model.BStory(document,
                         (global::Torvolio.CaltaRa.Model.IAECModelNode) building, storyProps, building.Props.BaseLevel, true);
-                    document.Insert((story), (environment).Foil, Document.UndoMode.None);
+                    document.Insert((story), (environment).Foil, Document.UndoMode.NoUndo);
                     environment.AddBuilding(building);
                     building.AddStory(story);
                     // Switches the active view to the new building's first foil so that drawing
@@ -429,7 +429,7 @@ namespace Torvolio.DalbeNia
                         viewMan.ViewMap.UpdateView(ViewUpdateReason.InvalidateView, (viewMan.ViewMap));
                     }
                 }
-                (story).Document.Insert((foil), (null), Document.UndoMode.CreateItem);
+                (story).Document.Insert((foil), (null), Document.UndoMode.SelfUndo);
                 story.AddFoil(foil);
                 // The story that received the foil becomes current so that the new active foil
                 // belongs to the current story.
@@ -457,7 +457,7 @@ namespace Torvolio.DalbeNia
                 {
                     return;
                 }
-                (foilShell).Document.Insert((subShell), (null), Document.UndoMode.CreateItem);
+                (foilShell).Document.Insert((subShell), (null), Document.UndoMode.SelfUndo);
                 // Added only when not already present, so the shell never lists the sub-shell
                 // twice.
                 if (!(foilShell).BaseObjectList.Contains((subShell)))

@@ -713,13 +713,13 @@ namespace Torvolio.CaltaRa
                             else
                             {
                                 var bchildTextPosition2 = new BChildTextPosition(view.Document, (BaseObject)baseObject, view, false, textProperties, childTextPositionProperties, aecelem.GetTextPosition());
-                                view.Document.Insert(bchildTextPosition2, bfoil, Document.UndoMode.CreateItem);
+                                view.Document.Insert(bchildTextPosition2, bfoil, Document.UndoMode.Redo);
                             }
                         }
                     }
                     if (baseObjectCollList?.Count > 0)
                     {
-                        view.Document.Remove(baseObjectCollList, Document.UndoMode.CreateItem);
+                        view.Document.Remove(baseObjectCollList, Document.UndoMode.Redo);
                     }
                 }
                 catch (Exception ex)

@@ -224,11 +224,11 @@ namespace Torvolio.CaltaRa
                 BEnvironment environment = new BEnvironment(e.Document);
                 // Setup objects are inserted with DontRecord so the starting structure cannot be
                 // undone.
-                e.Document.Insert(environment, foil, Document.UndoMode.None);
+                e.Document.Insert(environment, foil, Document.UndoMode.DontRecord);
 
                 // create a building
                 BBuilding basement = new BBuilding(e.Document, environment);
-                e.Document.Insert(basement, foil, Document.UndoMode.None);
+                e.Document.Insert(basement, foil, Document.UndoMode.DontRecord);
 
                 // create a story
                 StoryProperties storyProps = new StoryProperties();
@@ -243,14 +243,14 @@ namespace Torvolio.CaltaRa
                 storyProps.ObjectName = Strings.strDefaultStoryName;
                 // The first story is placed at the building's base level.
                 BStory storyLowestBasement = new BStory(e.Document, basement, storyProps, basement.Props.BaseLevel, true);
-                e.Document.Insert(storyLowestBasement, foil, Document.UndoMode.None);
+                e.Document.Insert(storyLowestBasement, foil, Document.UndoMode.DontRecord);
 
                 // add everything to the correct containers
                 environment.AddBuilding(basement);
                 basement.AddStory(storyLowestBasement);
 
                 BTerrain terrain = new BTerrain(e.Document, environment);
-                e.Document.Insert(terrain, foil, Document.UndoMode.None);
+                e.Document.Insert(terrain, foil, Document.UndoMode.DontRecord);
                 environment.Terrain = terrain;
 
                 BaseTerrainProperties baseTerrainProperties = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseTerrain), 0, typeof(BaseTerrainProperties)) as BaseTerrainProperties;
@@ -258,7 +258,7 @@ namespace Torvolio.CaltaRa
                 terrain.TerrainObject = new BaseTerrain(e.Document, baseTerrainProperties);
                 // The terrain object goes onto the document's foil shell, not the internal AEC
                 // foil.
-                e.Document.Insert(terrain.TerrainObject, e.Document.FoilShell, Document.UndoMode.None);
+                e.Document.Insert(terrain.TerrainObject, e.Document.FoilShell, Document.UndoMode.DontRecord);
 
                 // add handlers for observing selection and printing sequence changes
                 e.Document.SelectingBaseObject += new SelectObjectEventHandler(SelectingBaseObject);
@@ -501,7 +501,7 @@ namespace Torvolio.CaltaRa
 
                                     if (cladding.Room == null)
                                     {
-                                        e.Document.Remove(cladding, Document.UndoMode.None);
+                                        e.Document.Remove(cladding, Document.UndoMode.DontRecord);
                                     }
                                 }
 
@@ -515,7 +515,7 @@ namespace Torvolio.CaltaRa
                                     // causes that room to be removed from its story instead.
                                     if (floor.Room == null)
                                     {
-                                        e.Document.Remove(floor, Document.UndoMode.None);
+                                        e.Document.Remove(floor, Document.UndoMode.DontRecord);
                                     }
                                     else
                                     {
@@ -540,7 +540,7 @@ namespace Torvolio.CaltaRa
                                     // openings.
                                     if (Util.NearZero(ceiling.Contour.Area))
                                     {
-                                        e.Document.Remove(ceiling, Document.UndoMode.None);
+                                        e.Document.Remove(ceiling, Document.UndoMode.DontRecord);
                                     }
 
                                     BaseObjectCollList list_del = new BaseObjectCollList();
@@ -763,7 +763,7 @@ namespace Torvolio.CaltaRa
                                     {
                                         BaseObject baseObj = (BaseObject)o;
 
-                                        doc.Remove(baseObj, Document.UndoMode.None, false, false); // remove the object directly from container, don't update unused objects
+                                        doc.Remove(baseObj, Document.UndoMode.DontRecord, false, false); // remove the object directly from container, don't update unused objects
                                     }
 
                                     // then mark the whole foil for deletion

@@ -672,7 +672,7 @@ namespace Torvolio.PlugIns.Diagnostics
                     {
                         // Removals for one foil are applied together after its loop, with undo, so
                         // the foil's list is not changed during enumeration.
-                        aecDocument.Remove(removeObjList, Document.UndoMode.CreateItem);
+                        aecDocument.Remove(removeObjList, Document.UndoMode.Undo);
                     }
                 }
             }
@@ -682,7 +682,7 @@ namespace Torvolio.PlugIns.Diagnostics
                 foreach (BFoil foil in deleteObjList)
                 {
                     // Story-less foils are removed one by one, each with its own undo entry.
-                    aecDocument.Remove(foil, Document.UndoMode.CreateItem);
+                    aecDocument.Remove(foil, Document.UndoMode.Undo);
                 }
             }
         }
@@ -985,7 +985,7 @@ namespace Torvolio.PlugIns.Diagnostics
 
             if (delSections.Count > 0)
             {
-                Application.ActiveDocument.Remove((new BaseObjectCollList(delSections.ToArray())), Document.UndoMode.None);
+                Application.ActiveDocument.Remove((new BaseObjectCollList(delSections.ToArray())), Document.UndoMode.NoUndo);
             }
         }
 

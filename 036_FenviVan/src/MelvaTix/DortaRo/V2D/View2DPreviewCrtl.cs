@@ -307,7 +307,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             {
                 // The object is removed from the drawing first, then from the document with its
                 // undo data. Document errors are ignored.
-                view_123d.ViewFoil.Document.Remove(obj, Document.UndoMode.None, false);
+                view_123d.ViewFoil.Document.Remove(obj, Document.UndoMode.RemoveAllUndoStructure, false);
             }
             catch { }
         }
@@ -354,7 +354,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             // The object is moved into the preview's own document before being inserted, so it is
             // drawn by this view.
             obj.Document = view_123d.ViewFoil.Document;
-            view_123d.ViewFoil.Document.InsertExclusively(obj, ViewMap, Document.UndoMode.None);
+            view_123d.ViewFoil.Document.InsertExclusively(obj, ViewMap, Document.UndoMode.RemoveAllUndoStructure);
         }
 
         /// <summary>

@@ -316,7 +316,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                         {
                             beamRafter = new BeamRafter(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
                             beamRafter.ConstructSolidGeometry();
-                            beamRafter.AddUndoEntry(Document.UndoMode.CreateItem, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
+                            beamRafter.AddUndoEntry(Document.UndoMode.ModifyDocument, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
                             beamRafter.InsertTreeToDocument(TreeArgs.defaultTreeArgs, base.foil, true);
                         }
                         else

@@ -493,7 +493,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             tmpArea.AddChildElement(classRafter, false);
                         }
 
-                        tmpArea.AddUndoEntry(Document.UndoMode.None, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
+                        tmpArea.AddUndoEntry(Document.UndoMode.escape, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
                         tmpArea.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                     }
                     else

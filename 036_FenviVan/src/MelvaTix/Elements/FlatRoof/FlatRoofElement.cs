@@ -438,10 +438,10 @@
                     if (ReferenceEquals(this, root))
                     {
                         var updateData = GetUpdateData(TreeMutationReason.Changed);
-                        UpdateTree(Document.UndoMode.None, updateData, false, true, false);
+                        UpdateTree(Document.UndoMode.NoUndo, updateData, false, true, false);
                     }
                     else
-                        UpdateBough(this, Document.UndoMode.None);
+                        UpdateBough(this, Document.UndoMode.NoUndo);
                 }
                 else
                     Rebuild(true);

@@ -303,7 +303,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
                dragg.Parent = parentCrease;
                if (System.Windows.Forms.DialogResult.OK == dragg.ShowDialog(Torvolio.CyCore.Application.MDIParent as System.Windows.Forms.IWin32Window)) {
                   parentCrease.InitDelegates(TreeMutationReason.Inserted);
-                  parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
+                  parentCrease.InsertBough(dragg, Document.UndoMode.CreateUndoRedoElement);
                   return true;
                }
                else {
@@ -353,7 +353,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
                dragg.multiTool3D = null;
                dragg.Parent = parentCrease;
                parentCrease.InitDelegates(TreeMutationReason.Inserted);
-               parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
+               parentCrease.InsertBough(dragg, Document.UndoMode.CreateUndoRedoElement);
                (parentCrease.FindParent(typeof(BaseRoofShape))as BaseRoofShape).UpdateTree();
                return true;
             }

@@ -2333,7 +2333,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             ConstructSolidGeometryEx(true, false);
 
             object updateData = this.GetUpdateData(TreeMutationReason.Transformed);
-            this.UpdateTree(Document.UndoMode.None, updateData, false, true, false);
+            this.UpdateTree(Document.UndoMode.eDisableUndo, updateData, false, true, false);
         }
 
 
@@ -2403,7 +2403,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
             }
 
-            UpdateTree(Document.UndoMode.None, this, false, true, false);
+            UpdateTree(Document.UndoMode.eDisableUndo, this, false, true, false);
         }
 
         public void FireBaseObjectModifiedEventObjectChanged()
@@ -3661,7 +3661,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 !eventArgs.Reactive)
             {
                 // Only direct chimney value changes trigger an update, not reactive ones.
-                UpdateBough(this, Document.UndoMode.None);
+                UpdateBough(this, Document.UndoMode.eDisableUndo);
             }
         }
 
@@ -4185,7 +4185,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         }
                         else 
                         {
-                            this.UpdateBough(this, Document.UndoMode.None);
+                            this.UpdateBough(this, Document.UndoMode.eDisableUndo);
                         }
                     }
                 }

@@ -78,7 +78,7 @@ namespace Torvolio.CaltaRa.Mirror
 								bConstructionalElement.ConstructSolidGeometry();
 							}
 						}
-						document.Insert(baseObjectCollList, objects[0].Foil, Document.UndoMode.CreateItem);
+						document.Insert(baseObjectCollList, objects[0].Foil, Document.UndoMode.Normal);
 					}
 					document.DocUndoManager.CloseEntry();
 				}

@@ -362,7 +362,7 @@ namespace Torvolio.CaltaRa.Elements
       this.Document.ViewManRemove(this, false);
       // An element is added to undo only inside an open entry. The recursion records the whole
       // subtree.
-      if (undoMode == Document.UndoMode.CreateItem && this.Document.DocUndoManager.CurrentEntry != null)
+      if (Document.CreatesItem(undoMode) && this.Document.DocUndoManager.CurrentEntry != null)
         this.Document.DocUndoManager.AddElement(this);
 
       foreach (IAECElement child in this.children)
@@ -1275,7 +1275,7 @@ namespace Torvolio.CaltaRa.Elements
         // that's why the delegate methods 'delegateAddUndoEntry' has to set, too
         if (this.treeMutationdDelegates.delegateAddUndoEntry != null)
         {
-          this.Tree.AddUndoEntry(Document.UndoMode.CreateItem, UndoManager.UndoType.Changed);
+          this.Tree.AddUndoEntry(Document.UndoMode.KeepUndo, UndoManager.UndoType.Changed);
           return;
         }
       }
@@ -2031,7 +2031,7 @@ namespace Torvolio.CaltaRa.Elements
     {
       // An entry is opened only when none is open. Inside an open entry the element is expected to
       // be added by the caller, which keeps one undo entry per tree mutation.
-      if (undoMode == Document.UndoMode.CreateItem && this.Document.DocUndoManager.CurrentEntry == null)
+      if (Document.CreatesItem(undoMode) && this.Document.DocUndoManager.CurrentEntry == null)
       {
         this.Document.DocUndoManager.OpenEntry(undoType, GetTypeName(TypeNameCase.Singular));
         this.Document.DocUndoManager.AddElement(this);

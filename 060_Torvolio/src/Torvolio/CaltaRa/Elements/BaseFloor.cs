@@ -362,7 +362,7 @@ namespace Torvolio.CaltaRa.Elements
 			// its own.
 			if (eventArgs.Sender is BRoom && eventArgs.Description == BaseObjectEventDescription.Deleted)
 			{
-				Document.Remove(this, Document.UndoMode.None);
+				Document.Remove(this, Document.UndoMode.Silent);
 				return;
 			}
 			foreach (IAECElement aecElement in Openings)

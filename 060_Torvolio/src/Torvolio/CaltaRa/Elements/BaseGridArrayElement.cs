@@ -396,11 +396,11 @@ namespace Torvolio.CaltaRa.Elements
 								{
 									object updateData = GetUpdateData( TreeMutationReason.Changed );
 
-									UpdateTree( Document.UndoMode.None, updateData, false, true, false );
+									UpdateTree( Document.UndoMode.DoesNotProduceUndo, updateData, false, true, false );
 								}
 								else
 								{
-									UpdateBough( this, Document.UndoMode.None );
+									UpdateBough( this, Document.UndoMode.DoesNotProduceUndo );
 								}
 							}
 						}

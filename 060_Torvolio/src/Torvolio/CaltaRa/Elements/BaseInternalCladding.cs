@@ -189,7 +189,7 @@ namespace Torvolio.CaltaRa.Elements
 			// removal goes through the undo path.
 			if (eventArgs.Sender is Torvolio.CaltaRa.Model.BRoom && eventArgs.Description == Torvolio.CyCore.BaseObjectEventDescription.DocumentRemove)
 			{
-				base.Document.Remove(this, Document.UndoMode.CreateItem);
+				base.Document.Remove(this, Document.UndoMode.Undo);
 				return;
 			}
 			// Only notifications whose sender is one of this element's openings are handled

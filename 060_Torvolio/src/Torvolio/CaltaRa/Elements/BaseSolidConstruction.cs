@@ -744,9 +744,9 @@ namespace Torvolio.CaltaRa.Elements
             BaseSolidSubtraction sub = new BaseSolidSubtraction(doc, this);
             // Removal and insertion both skip undo, so this conversion cannot be undone. The
             // transformation is copied after insertion.
-            this.objectDocument.Remove(this, Document.UndoMode.None);
+            this.objectDocument.Remove(this, Document.UndoMode.NoUndo);
             sub.ConstructSolidGeometry();
-            this.objectDocument.Insert(sub, foil, Document.UndoMode.None);
+            this.objectDocument.Insert(sub, foil, Document.UndoMode.NoUndo);
             sub.Transformation.CopyValuesFrom(this.transformation);
 
         }

@@ -528,7 +528,7 @@ namespace Torvolio.CaltaRa.Elements
                 case BaseObjectEventDescription.Deleted:
                     if (this._aperture != null)
                     {
-                        Document.Remove(this._aperture, Document.UndoMode.None);
+                        Document.Remove(this._aperture, Document.UndoMode.NONE);
                     }
                     break;
                 case BaseObjectEventDescription.Added:
@@ -539,7 +539,7 @@ namespace Torvolio.CaltaRa.Elements
                         if (baseStair != null && baseStair.Props.StairAperture)
                         {
                             Document.Remove(baseStair.Aperture, 
-                                            Document.UndoMode.None, 
+                                            Document.UndoMode.NONE, 
                                             true, true);
                         }
                     }
@@ -928,7 +928,7 @@ namespace Torvolio.CaltaRa.Elements
             {
                 if (this._aperture != null)
                 {
-                    this.Document.Remove(this._aperture, Document.UndoMode.None, false, true);
+                    this.Document.Remove(this._aperture, Document.UndoMode.NONE, false, true);
                     this.DeleteAperture();
                 }
                 return;
@@ -992,7 +992,7 @@ namespace Torvolio.CaltaRa.Elements
             // whatever is held is disposed and a fresh hole is built.
             if (this._aperture?.Foil != null)
             {
-                this.Document.Remove(this._aperture, Document.UndoMode.None, false, false);
+                this.Document.Remove(this._aperture, Document.UndoMode.NONE, false, false);
             }
             else if (this._aperture == null)
             {

@@ -956,7 +956,7 @@ namespace Torvolio.CaltaRa.Elements
                 // The text is removed without its own undo entry. If the top cloned undo object is
                 // this window, the text is reparented to that clone so undo restores it with the
                 // window.
-                this.objectDocument.Remove(sillText, Document.UndoMode.None);
+                this.objectDocument.Remove(sillText, Document.UndoMode.NoUndo);
                 if (this.Document.DocUndoManager.CurrentEntry != null)
                 {
                     Object cloned = this.Document.DocUndoManager.CurrentEntry.ClonedObjStack.Peek();

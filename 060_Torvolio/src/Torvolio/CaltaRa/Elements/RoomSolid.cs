@@ -325,7 +325,7 @@ namespace Torvolio.CaltaRa.Elements
 				if (eventArgs.Description == BaseObjectEventDescription.OnDelete)
 				{
 					// The parent room was deleted, so this solid is removed too.
-					Document.Remove(this, Document.UndoMode.None);
+					Document.Remove(this, Document.UndoMode.UndoImpossible);
 				}
 			}
 		}

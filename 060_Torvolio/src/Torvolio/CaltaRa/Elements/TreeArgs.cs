@@ -76,6 +76,6 @@ namespace Torvolio.CaltaRa.Elements
 		/// <summary>
 		/// Default TreeArgs.
 		/// </summary>
-		public static readonly TreeArgs defaultTreeArgs = new TreeArgs(Document.UndoMode.None, false, true, false);
+		public static readonly TreeArgs defaultTreeArgs = new TreeArgs(Document.UndoMode.UndoImpossible, false, true, false);
 	}
 }

@@ -207,7 +207,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 // Undo of add or delete first removes all stories without undo, and then the
                 // restored building reinserts its own stories.
-                RemoveAllStories(Document.UndoMode.None);
+                RemoveAllStories(Document.UndoMode.Without);
                 BBuilding undoBuilding = eventArgs.Data as BBuilding;
                 if(undoBuilding != null)
                 {
@@ -1233,7 +1233,7 @@ namespace Torvolio.CaltaRa.Model
                         ((BMeasure)baseObject).InsertionBeforeUpdate = true;
                     }
                     // Insert copied _objects into new foil.
-                    Document.Insert(newFoil, null, Document.UndoMode.None);
+                    Document.Insert(newFoil, null, Document.UndoMode.Without);
 
                     foreach (IBaseObject baseObject in measures)
                     {
@@ -1264,7 +1264,7 @@ namespace Torvolio.CaltaRa.Model
                             BRoom room = newStory.Rooms[n];
 
                             // Insert the room and the floor into the new foils
-                            Document.Insert(room, newFoil, Document.UndoMode.None);
+                            Document.Insert(room, newFoil, Document.UndoMode.Without);
 
                             // This takes the source room at the same index as the new room, so the
                             // two room lists have to stay in the same order.
@@ -1293,7 +1293,7 @@ namespace Torvolio.CaltaRa.Model
                 CurrentStory = newStory;
                 newStory.UpdateCeiling();
                 // Insert the new story into the parent foil.
-                Document.Insert(newStory, Foil, Document.UndoMode.CreateItem); // let the undo buffer run a backup
+                Document.Insert(newStory, Foil, Document.UndoMode.With); // let the undo buffer run a backup
                 Document.DocUndoManager.CloseEntry();
 
                 foreach (IBaseObject chimney in env.GetObjects(ObjectSearchScope.GivenObject, this, typeof(Torvolio.CaltaRa.Elements.BaseChimney)))
@@ -1365,8 +1365,8 @@ namespace Torvolio.CaltaRa.Model
                 {
                     BFoil foil = (BFoil)baseObj;
                     // .. and then remove later without generating undo entries
-                    newStory.RemoveFoil(foil, true, Document.UndoMode.None);
-                    Document.Remove(foil, Document.UndoMode.None, false, false);
+                    newStory.RemoveFoil(foil, true, Document.UndoMode.Without);
+                    Document.Remove(foil, Document.UndoMode.Without, false, false);
                 }
                 deleteList.Clear();
 
@@ -1378,7 +1378,7 @@ namespace Torvolio.CaltaRa.Model
                 if (newStory.Foil != null)
                 {
                     // Remove the new story from the parent foil.
-                    Document.Remove(newStory, Document.UndoMode.None, false, false);
+                    Document.Remove(newStory, Document.UndoMode.Without, false, false);
                 }
 
                 // The entry may still be open when the exception is thrown before CloseEntry, so
@@ -1470,7 +1470,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 BStory newStory = new BStory(Document, this, story.Props, this.Props.BaseLevel, true);
 
-                Document.Insert(newStory, Foil, Document.UndoMode.None); // Let the undo buffer make a backup
+                Document.Insert(newStory, Foil, Document.UndoMode.Without); // Let the undo buffer make a backup
                 _currentStory = newStory;
                 Torvolio.CyCore.Application.ActiveViewMap.ActiveFoil = newStory.CurrentFoil;
                 _stories.Add(newStory);
@@ -1560,7 +1560,7 @@ namespace Torvolio.CaltaRa.Model
                 }
                 else
                 {
-                    Document.Insert(story, sourceFoil, Document.UndoMode.None);
+                    Document.Insert(story, sourceFoil, Document.UndoMode.Without);
                     story.InsertAllFoils();
                 }
             }

@@ -290,7 +290,7 @@ namespace Torvolio.CaltaRa.Model
 				return;
 
 			//an undo entry with more children can be opened here
-			if (undoMode == Document.UndoMode.CreateItem)
+			if (Document.CreatesItem(undoMode))
 				this.Document.DocUndoManager.OpenEntry(
 				  CyCore.UndoRedo.UndoManager.UndoType.Deleted,
 				  ResourceHelper.GetString("strBuildingSingular"));
@@ -302,7 +302,7 @@ namespace Torvolio.CaltaRa.Model
 			this.Document.Remove(building, undoMode);
 
 			//close the undo entry, not the entire document
-			if (undoMode == Document.UndoMode.CreateItem)
+			if (Document.CreatesItem(undoMode))
 				this.Document.DocUndoManager.CloseEntry();
 
 			//after deleting the current building, the property CurrentBuilding

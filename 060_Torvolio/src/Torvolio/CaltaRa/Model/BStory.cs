@@ -976,7 +976,7 @@ namespace Torvolio.CaltaRa.Model
 				case BaseObjectEventDescription.ObjectUndoRemoved: // and its undo removal
 				{
 					// Removing or cutting the storey also takes its layers out, without undo.
-					this.RemoveAllFoils(Document.UndoMode.None);
+					this.RemoveAllFoils(Document.UndoMode.IgnoreUndo);
 					break;
 				}
 				case BaseObjectEventDescription.Restored:

@@ -557,7 +557,7 @@ namespace Torvolio.CaltaRa.Model
                 newRooms.Remove(room);
             }
 
-            Document.Remove(room, Document.UndoMode.None);
+            Document.Remove(room, Document.UndoMode.IgnoreUndo);
         }
 
         /// <summary>
@@ -1203,9 +1203,9 @@ namespace Torvolio.CaltaRa.Model
             }
 
             bRoom.CreateFloor(this.currentFoil, false, segmentList);
-            Document.Insert(bRoom.Floor, this.currentFoil, Document.UndoMode.None);
+            Document.Insert(bRoom.Floor, this.currentFoil, Document.UndoMode.IgnoreUndo);
 
-            AddRoom(bRoom, this.CurrentFoil, Document.UndoMode.None);
+            AddRoom(bRoom, this.CurrentFoil, Document.UndoMode.IgnoreUndo);
 
             UpdateWallLayouts(bRoom, segmentList);
             return bRoom;
@@ -1397,7 +1397,7 @@ namespace Torvolio.CaltaRa.Model
             wp.PlanePoint.z = this.Level;
             BFoilAEC foil = new BFoilAEC(this.Document, this, ResourceHelper.GetString("strFoilPlanView"), wp);
 
-            Document.Insert(foil, null, Document.UndoMode.None);
+            Document.Insert(foil, null, Document.UndoMode.IgnoreUndo);
 
             AddFoil(foil);
         }
@@ -1452,7 +1452,7 @@ namespace Torvolio.CaltaRa.Model
             propsList.Add(blp);
 
             BaseCeiling ceiling = new BaseCeiling(this.Document, this.currentFoil, ceilingContour, this, propsList);
-            Document.Insert(ceiling, this.currentFoil, Document.UndoMode.None);
+            Document.Insert(ceiling, this.currentFoil, Document.UndoMode.IgnoreUndo);
         }
 
         /// <summary>
@@ -1466,7 +1466,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 while (ceiling != null)
                 {
-                    Document.Remove(ceiling, Document.UndoMode.None);
+                    Document.Remove(ceiling, Document.UndoMode.IgnoreUndo);
                     ceiling = GetCeiling();
                 }
 
@@ -1480,7 +1480,7 @@ namespace Torvolio.CaltaRa.Model
             {
                 if (ceiling != null)
                 {
-                    Document.Remove(ceiling, Document.UndoMode.None);
+                    Document.Remove(ceiling, Document.UndoMode.IgnoreUndo);
                 }
 
                 return;

@@ -251,13 +251,13 @@ namespace Torvolio.CaltaRa.MultiMeasurement
                     // The bool passed with each chain is true for left and top and false for right
                     // and bottom.
                     BMeasureMultiAEC instance1 = new BMeasureMultiAEC(document, templateList, mQuote1, true);
-                    document.Insert(instance1, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
+                    document.Insert(instance1, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
                     BMeasureMultiAEC instance2 = new BMeasureMultiAEC(document, templateList, mQuote2, false);
-                    document.Insert(instance2, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
+                    document.Insert(instance2, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
                     BMeasureMultiAEC instance3 = new BMeasureMultiAEC(document, templateList, mQuote3, false);
-                    document.Insert(instance3, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
+                    document.Insert(instance3, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
                     BMeasureMultiAEC instance4 = new BMeasureMultiAEC(document, templateList, mQuote4, true);
-                    document.Insert(instance4, currentStory.CurrentFoil, Document.UndoMode.CreateItem);
+                    document.Insert(instance4, currentStory.CurrentFoil, Document.UndoMode.AddToEntry);
                     document.DocUndoManager.CloseEntry();
                 }
             }

@@ -580,7 +580,7 @@ namespace Torvolio.PlugIns.PowerPlan
 							// always remove all power symbols, in case we change the properties, we have to create them again
 							collDel.AddRange(tmpSymbols.ToArray());
 							if (collDel.Count > 0)   // we delete every power symbols and recreate them no, since they were added as BaseObjects
-								view.Document.Remove(collDel, CyCore.Document.UndoMode.None);
+								view.Document.Remove(collDel, CyCore.Document.UndoMode.NoUndo);
 
 							if (power.Create) // add new symbols
 							{
@@ -649,7 +649,7 @@ namespace Torvolio.PlugIns.PowerPlan
 								{
 									CyCore.WorkingPlane wp = new CyCore.WorkingPlane(room.Foil.WorkingPlane);
 									foil = new BFoilPowerSymbols(view.Document, room.Story, CaltaRa.ResourceHelper.GetString("strPowerFoil"), wp);
-									view.Document.Insert(foil, null, CyCore.Document.UndoMode.None);
+									view.Document.Insert(foil, null, CyCore.Document.UndoMode.NoUndo);
 									room.Story.AddFoil(foil);
 								}
 
@@ -669,10 +669,10 @@ namespace Torvolio.PlugIns.PowerPlan
 										symbol.IsViewSpecific = false;
 									}
 								}
-								view.Document.Insert(collAdd, foil, CyCore.Document.UndoMode.None);
+								view.Document.Insert(collAdd, foil, CyCore.Document.UndoMode.NoUndo);
 							}
 							else if (collDel.Count > 0) // remove symbols
-								view.Document.Remove(collDel, CyCore.Document.UndoMode.None);
+								view.Document.Remove(collDel, CyCore.Document.UndoMode.NoUndo);
 						}
 					}
 				}

@@ -187,7 +187,7 @@ namespace DortaRo.Common.Tools.Roof
         ((AECElement) roofOpening).Parent = (IAECElement) baseRoofCrease;
         ((AECElement) roofOpening).InitDelegates(TreeMutationReason.Inserted);
         ((AECElement) baseRoofCrease).InitDelegates(TreeMutationReason.Inserted);
-        ((AECElement) baseRoofCrease).InsertBough((AECElement) roofOpening, Document.UndoMode.CreateItem);
+        ((AECElement) baseRoofCrease).InsertBough((AECElement) roofOpening, Document.UndoMode.addElement);
         return true;
       }
       catch (Exception ex)

@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
           // UpdateTree would rebuild from stale data.
           baseObj.CopySectionPropertiesToTheRoofShapeStructure(baseObj.ShapeProps);
         }
-        roof.UpdateTree(Document.UndoMode.None, null, false, true, false);
+        roof.UpdateTree(Document.UndoMode.doNotAddUndoRedoEntries, null, false, true, false);
       }
       catch { }
       finally {

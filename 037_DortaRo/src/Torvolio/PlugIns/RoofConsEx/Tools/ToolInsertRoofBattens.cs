@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
           baseObj.ShapeProps.ClearBuffer();
           baseObj.CopySectionPropertiesToTheRoofShapeStructure(baseObj.ShapeProps);
         }
-        roof.UpdateTree(Document.UndoMode.None, null, false, true, false);
+        roof.UpdateTree(Document.UndoMode.doNotAddUndoRedoEntries, null, false, true, false);
       }
       catch { }
       finally {

@@ -419,7 +419,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				RebuildWire(wire, wiredElement);
 				m_wires.Add(wire);
 				// Inserted without undo, so creating a wire never becomes a separate undo step.
-				objectDocument.Insert(wire, objectFoil, Document.UndoMode.None);
+				objectDocument.Insert(wire, objectFoil, Document.UndoMode.NoUndo);
 			}
 		}
 
@@ -457,7 +457,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			{
 				foreach (BaseWire wire in m_wires)
 				{
-					objectDocument.Remove(wire, Document.UndoMode.None, true, false);
+					objectDocument.Remove(wire, Document.UndoMode.NoUndo, true, false);
 				}
 				m_wires.Clear();
 				return;
@@ -466,7 +466,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 			int wireIndex = GetWireIndex(targetObject);
 			if (wireIndex >= 0)
 			{
-				objectDocument.Remove(m_wires[wireIndex], Document.UndoMode.None, true, false);
+				objectDocument.Remove(m_wires[wireIndex], Document.UndoMode.NoUndo, true, false);
 				m_wires.RemoveAt(wireIndex);
 			}
 		}

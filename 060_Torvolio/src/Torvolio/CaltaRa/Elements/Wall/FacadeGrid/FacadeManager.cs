@@ -656,7 +656,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
                 ResourceHelper.GetString("strInsertFacade"));
 
             doc.Insert(facadeElem, facadeWall.Foil);
-            facadeElem.InsertChildrenToDocument(Document.UndoMode.CreateItem, true);
+            facadeElem.InsertChildrenToDocument(Document.UndoMode.AddToUndo, true);
 
             facadeElem.IsSelected = false;
 
