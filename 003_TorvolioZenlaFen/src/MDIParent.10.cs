@@ -2473,7 +2473,7 @@ namespace Torvolio.ZenlaFen
                                     new ToolPOV(document, spView.ActiveFoil,
                                         ResourceHelper.GetString("strPlacingPOV"),
                                         null,
-                                        Tool.ExclusiveMode.Nestable);
+                                        Tool.ExclusiveMode.NO_EXCLUSIVE);
                                 spView.Document.ToolStack.Push(tmpTool);
                             }
                         }
@@ -2636,7 +2636,7 @@ namespace Torvolio.ZenlaFen
                                 // ReplaceTexture.
                                 Tool tmpTool = new ToolReplaceMaterial(view3DTmp20.Document,
                                     view3DTmp20.ActiveFoil, Torvolio.CyCore.ResourceHelper.GetString("strReplaceMaterial"),
-                                    null, Tool.ExclusiveMode.Nestable, false);
+                                    null, Tool.ExclusiveMode.NO_EXCLUSIVE, false);
                                 view3DTmp20.Document.ToolStack.Push(tmpTool);
                             }
                             else if (buttons == MouseButtons.Right)
@@ -2655,7 +2655,7 @@ namespace Torvolio.ZenlaFen
                                 // true makes the shared replace tool work on textures.
                                 Tool tmpTool = new ToolReplaceMaterial(view3DTmp21.Document,
                                     view3DTmp21.ActiveFoil, ResourceHelper.GetString("strReplaceTexture"),
-                                    null, Tool.ExclusiveMode.Nestable, true);
+                                    null, Tool.ExclusiveMode.NO_EXCLUSIVE, true);
                                 view3DTmp21.Document.ToolStack.Push(tmpTool);
                             }
                             else if (buttons == MouseButtons.Right)
@@ -2673,7 +2673,7 @@ namespace Torvolio.ZenlaFen
                             {
                                 Tool tmpTool = new ToolEditMaterial(view3DTmp22.Document,
                                     view3DTmp22.ActiveFoil, ResourceHelper.GetString("strEditMaterial"),
-                                    null, Tool.ExclusiveMode.Nestable);
+                                    null, Tool.ExclusiveMode.NO_EXCLUSIVE);
                                 view3DTmp22.Document.ToolStack.Push(tmpTool);
                             }
                             else if (buttons == MouseButtons.Right)

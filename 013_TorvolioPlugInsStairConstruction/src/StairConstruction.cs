@@ -350,7 +350,7 @@ namespace Torvolio.PlugIns.StairConstruction
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextStair2Points"),
                                                 null,
-                                                Tool.ExclusiveMode.Exclusive,
+                                                Tool.ExclusiveMode.ToolCapsulesAllOtherTools,
                                                 StairTool.CursorType.TwoPoints
                                                 );
                 Trace.WriteLine(" > New Tool : Tool polygonal Stair");
@@ -369,7 +369,7 @@ namespace Torvolio.PlugIns.StairConstruction
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextPolygonalStairs"),
                                                 null,
-                                                Tool.ExclusiveMode.Exclusive,
+                                                Tool.ExclusiveMode.ToolCapsulesAllOtherTools,
                                                 StairTool.CursorType.TapeWorm
                                                 );
                 Trace.WriteLine(" > New Tool : Tool polygonal Stair");
@@ -389,7 +389,7 @@ namespace Torvolio.PlugIns.StairConstruction
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextLandingStairs"),
                                                 null,
-                                                Tool.ExclusiveMode.Exclusive,
+                                                Tool.ExclusiveMode.ToolCapsulesAllOtherTools,
                                                 StairTool.CursorType.TapeWorm
                                                 );
                 Trace.WriteLine(" > New Tool : Tool landing Stair");

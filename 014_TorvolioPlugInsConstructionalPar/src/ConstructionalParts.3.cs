@@ -122,41 +122,41 @@ namespace Torvolio.PlugIns.ConstructionalParts
         bool promptToDeleteObjects = !(commandId.ToString().ToLower() == "8d08b720-bc25-4b33-b89b-6a0cfaac99f3");
         if (commandId == ResourceHelper.GetGuid("WallOuter"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.Outer, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.Outer, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.CarryingInner, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.CarryingInner, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallNotCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.NotCarryingInner, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.NotCarryingInner, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallLightWeight"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.LightWeight, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.LightWeight, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallMoveable"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.Moveable, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.Moveable, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallDivideRoom"))
         {
           // The divide-room tool takes no prompt flag, so the deletion prompt choice does not
           // reach it.
-          Tool tool = (Tool) new DivideRoomWallTool(view.Document, view.ActiveFoil, Strings.strDivideRoomWall, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints);
+          Tool tool = (Tool) new DivideRoomWallTool(view.Document, view.ActiveFoil, Strings.strDivideRoomWall, null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallFacade"))
         {
           // Facade walls always use the sequenced cursor, even in this two-point entry, and are
           // always built as outer walls.
-          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else
@@ -178,32 +178,32 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         if (commandId == ResourceHelper.GetGuid("WallOuter"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, true, false, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, true, false, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.CarryingInner, true, false, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.CarryingInner, true, false, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallNotCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.NotCarryingInner, true, false, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.NotCarryingInner, true, false, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallLightWeight"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.LightWeight, true, false, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.LightWeight, true, false, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallMoveable"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Moveable, true, false, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Moveable, true, false, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallFacade"))
         {
-          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, true, false, false);
+          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, true, false, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else
@@ -225,32 +225,32 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         if (commandId == ResourceHelper.GetGuid("WallOuter"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.Outer, false, true, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.Outer, false, true, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.CarryingInner, false, true, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.CarryingInner, false, true, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallNotCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.NotCarryingInner, false, true, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.NotCarryingInner, false, true, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallLightWeight"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.LightWeight, false, true, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.LightWeight, false, true, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallMoveable"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPoints, WallType.Moveable, false, true, false);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPoints, WallType.Moveable, false, true, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallFacade"))
         {
-          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, true, false);
+          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, true, false);
           view.Document.ToolStack.Push(tool, true);
         }
         else
@@ -294,37 +294,37 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         if (commandId == ResourceHelper.GetGuid("WallOuter"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.CarryingInner, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.CarryingInner, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallNotCarryingInner"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.NotCarryingInner, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.NotCarryingInner, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallLightWeight"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.LightWeight, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.LightWeight, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallMoveable"))
         {
-          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Moveable, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new WallTool(view.Document, view.ActiveFoil, Strings.strWall, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Moveable, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallDivideRoom"))
         {
-          Tool tool = (Tool) new DivideRoomWallTool(view.Document, view.ActiveFoil, Strings.strDivideRoomWall, null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced);
+          Tool tool = (Tool) new DivideRoomWallTool(view.Document, view.ActiveFoil, Strings.strDivideRoomWall, null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced);
           view.Document.ToolStack.Push(tool, true);
         }
         else if (commandId == ResourceHelper.GetGuid("WallFacade"))
         {
-          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Exclusive, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, false, promptToDeleteObjects);
+          Tool tool = (Tool) new FacadeWallTool(view.Document, view.ActiveFoil, Strings.strWallFacade, (Cursor) null, Tool.ExclusiveMode.Restricted, WallTool.CursorType.TwoPointsSequenced, WallType.Outer, false, false, promptToDeleteObjects);
           view.Document.ToolStack.Push(tool, true);
         }
         else
@@ -343,19 +343,19 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
       if (commandId == ResourceHelper.GetGuid("SupportEllipticalTool"))
       {
-        Tool tool = (Tool) new SupportEllipticalToolOnePoint(view.Document, view.ActiveFoil, Strings.strSupport, null, Tool.ExclusiveMode.Exclusive);
+        Tool tool = (Tool) new SupportEllipticalToolOnePoint(view.Document, view.ActiveFoil, Strings.strSupport, null, Tool.ExclusiveMode.Restricted);
         view.Document.ToolStack.Push(tool, true);
       }
       else if (commandId == ResourceHelper.GetGuid("SupportRectTool"))
       {
-        Tool tool = (Tool) new SupportRectToolOnePoint(view.Document, view.ActiveFoil, Strings.strSupport, null, Tool.ExclusiveMode.Exclusive);
+        Tool tool = (Tool) new SupportRectToolOnePoint(view.Document, view.ActiveFoil, Strings.strSupport, null, Tool.ExclusiveMode.Restricted);
         view.Document.ToolStack.Push(tool, true);
       }
       else
       {
         if (!(commandId == Guid.Empty))
           return;
-        Tool tool = (Tool) new SupportEllipticalToolOnePoint(view.Document, view.ActiveFoil, Strings.strSupport, null, Tool.ExclusiveMode.Exclusive);
+        Tool tool = (Tool) new SupportEllipticalToolOnePoint(view.Document, view.ActiveFoil, Strings.strSupport, null, Tool.ExclusiveMode.Restricted);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -373,7 +373,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         if (view == null || !view.IsGraphicView || view.Document == null)
           return;
-        Tool tool = (Tool) new CeilingToolRectangle(view.Document, view.ActiveFoil, Strings.strCeiling, null, Tool.ExclusiveMode.Exclusive);
+        Tool tool = (Tool) new CeilingToolRectangle(view.Document, view.ActiveFoil, Strings.strCeiling, null, Tool.ExclusiveMode.Restricted);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -388,7 +388,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         if (view == null || !view.IsGraphicView || view.Document == null)
           return;
-        Tool tool = (Tool) new CeilingToolPolygon(view.Document, view.ActiveFoil, Strings.strCeiling, null, Tool.ExclusiveMode.Exclusive);
+        Tool tool = (Tool) new CeilingToolPolygon(view.Document, view.ActiveFoil, Strings.strCeiling, null, Tool.ExclusiveMode.Restricted);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -445,14 +445,14 @@ namespace Torvolio.PlugIns.ConstructionalParts
         return;
       if (commandId == ResourceHelper.GetGuid("HoleWallTool") || commandId == Guid.Empty)
       {
-        Tool tool = (Tool) new HoleWallTool(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive);
+        Tool tool = (Tool) new HoleWallTool(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted);
         view.Document.ToolStack.Push(tool, true);
       }
       else
       {
         if (!(commandId == ResourceHelper.GetGuid("HoleCeilingTool")))
           return;
-        Tool tool = (Tool) new HoleCeilingTool(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive);
+        Tool tool = (Tool) new HoleCeilingTool(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -465,14 +465,14 @@ namespace Torvolio.PlugIns.ConstructionalParts
       // tool.
       if (commandId == ResourceHelper.GetGuid("HoleWallTool") || commandId == Guid.Empty)
       {
-        Tool tool = (Tool) new HoleToolRectangle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive, HoleType.Wall);
+        Tool tool = (Tool) new HoleToolRectangle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted, HoleType.Wall);
         view.Document.ToolStack.Push(tool, true);
       }
       else
       {
         if (!(commandId == ResourceHelper.GetGuid("HoleCeilingTool")))
           return;
-        Tool tool = (Tool) new HoleToolRectangle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive, HoleType.Ceiling);
+        Tool tool = (Tool) new HoleToolRectangle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted, HoleType.Ceiling);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -484,14 +484,14 @@ namespace Torvolio.PlugIns.ConstructionalParts
       // The id picks a wall or ceiling hole for the circle tool; an empty Guid means wall.
       if (commandId == ResourceHelper.GetGuid("HoleWallTool") || commandId == Guid.Empty)
       {
-        Tool tool = (Tool) new HoleToolCircle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive, HoleType.Wall);
+        Tool tool = (Tool) new HoleToolCircle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted, HoleType.Wall);
         view.Document.ToolStack.Push(tool, true);
       }
       else
       {
         if (!(commandId == ResourceHelper.GetGuid("HoleCeilingTool")))
           return;
-        Tool tool = (Tool) new HoleToolCircle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive, HoleType.Ceiling);
+        Tool tool = (Tool) new HoleToolCircle(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted, HoleType.Ceiling);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -503,14 +503,14 @@ namespace Torvolio.PlugIns.ConstructionalParts
       // The id picks a wall or ceiling hole for the polygon tool; an empty Guid means wall.
       if (commandId == ResourceHelper.GetGuid("HoleWallTool") || commandId == Guid.Empty)
       {
-        Tool tool = (Tool) new HoleToolPolygon(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive, HoleType.Wall);
+        Tool tool = (Tool) new HoleToolPolygon(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted, HoleType.Wall);
         view.Document.ToolStack.Push(tool, true);
       }
       else
       {
         if (!(commandId == ResourceHelper.GetGuid("HoleCeilingTool")))
           return;
-        Tool tool = (Tool) new HoleToolPolygon(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Exclusive, HoleType.Ceiling);
+        Tool tool = (Tool) new HoleToolPolygon(view.Document, view.ActiveFoil, Strings.strHole, null, Tool.ExclusiveMode.Restricted, HoleType.Ceiling);
         view.Document.ToolStack.Push(tool, true);
       }
     }

@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         FoundationToolStripes tool = new FoundationToolStripes(view.Document, view.ActiveFoil, Resources.Strings.strFoundationToolName,
                                                                null, WallTool.CursorType.TwoPoints,
-                                                               Tool.ExclusiveMode.Exclusive, false, false);
+                                                               Tool.ExclusiveMode.Foundation, false, false);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       if (view != null && view.IsGraphicView && view.Document != null)
       {
         FoundationToolStripes tool = new FoundationToolStripes(view.Document, view.ActiveFoil, Resources.Strings.strFoundationToolName,
-                                                               null, WallTool.CursorType.TwoPointsSequenced, Tool.ExclusiveMode.Exclusive,
+                                                               null, WallTool.CursorType.TwoPointsSequenced, Tool.ExclusiveMode.Foundation,
                                                                false,
                                                                false);
         view.Document.ToolStack.Push(tool, true);

@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 			{
 				// Exclusivity and start view map are base class fields, so they are set here
 				// rather than passed to the base constructor.
-				exclusivityMode	 = ExclusiveMode.Exclusive;	// set a base class variable
+				exclusivityMode	 = ExclusiveMode.ExclusiveOfRZ;	// set a base class variable
 				startViewMap	 = viewMap;						// set a base class variable
 
 				if (this.foil is BFoilAEC)

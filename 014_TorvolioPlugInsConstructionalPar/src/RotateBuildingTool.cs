@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 			public RotateBuildingTool(IViewMap viewMap, Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode, bool withReferencePoint)
 				: base(doc, foil, undoText, cursor, exclusiveMode)
 			{
-				exclusivityMode	 = ExclusiveMode.Exclusive;	// set a base class variable
+				exclusivityMode	 = ExclusiveMode.ExclusiveOfRZ;	// set a base class variable
 				startViewMap	 = viewMap;						// set a base class variable
 
 				BFoilAEC aecFoil = this.foil as BFoilAEC;

@@ -427,7 +427,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			if (view != null && view.IsGraphicView && view.Document != null)
 			{
-				RoofToolRect roofToolRect = new RoofToolRect(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nestable);
+				RoofToolRect roofToolRect = new RoofToolRect(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nonexclusive);
 				view.Document.ToolStack.Push(roofToolRect, true);
 			}
 		}
@@ -436,7 +436,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			if (view != null && view.IsGraphicView && view.Document != null)
 			{
-				RoofToolPoly roofToolPoly = new RoofToolPoly(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nestable);
+				RoofToolPoly roofToolPoly = new RoofToolPoly(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nonexclusive);
 				view.Document.ToolStack.Push(roofToolPoly, true);
 			}
 		}
@@ -458,7 +458,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// The how-tool receives the ID of the dormer shape tool it sits under, which
 				// selects the dormer type.
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeOnePoint toolDormerShapeOnePoint = new ToolDormerShapeOnePoint(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow1"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
+				ToolDormerShapeOnePoint toolDormerShapeOnePoint = new ToolDormerShapeOnePoint(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow1"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeOnePoint, true);
 			}
 		}
@@ -469,7 +469,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				eDormerTypes edormerTypes = eDormerTypes.Gable;
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeTwoPoints toolDormerShapeTwoPoints = new ToolDormerShapeTwoPoints(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow2Points"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
+				ToolDormerShapeTwoPoints toolDormerShapeTwoPoints = new ToolDormerShapeTwoPoints(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow2Points"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeTwoPoints, true);
 			}
 		}
@@ -480,7 +480,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				eDormerTypes edormerTypes = eDormerTypes.Gable;
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeRelative toolDormerShapeRelative = new ToolDormerShapeRelative(view.Document, view.ActiveFoil, ResourceHelper.GetString("strHowPlaceReference"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
+				ToolDormerShapeRelative toolDormerShapeRelative = new ToolDormerShapeRelative(view.Document, view.ActiveFoil, ResourceHelper.GetString("strHowPlaceReference"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeRelative, true);
 			}
 		}

@@ -20,7 +20,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		/// <summary>
 		/// A default cursor is created only when none is passed in.
 		/// </summary>
-		public RoofToolPoly(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Polygon)
+		public RoofToolPoly(Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, Tool.ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, PolyType.Poly)
 		{
 			properties = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseRoofShape), 0) as RoofShapeProperties;
 			if (properties == null)

@@ -735,7 +735,7 @@ namespace Brivelin.PlugIns.PsiTherm
 	                        // This uses the same guards as the surface tool, but starts a
 	                        // closed-polyline tool instead of a convex rectangle.
 	                        CyCore_Tools_Tool tcreate = new ToolCreateElementsCreateSurfaceWithU(view.Document, view.ActiveFoil, Resources.Strings.strTTCreateSurfaceWithU,
-	                            CyCore_Tools_ToolPolygon.PolyType.Closed);
+	                            CyCore_Tools_ToolPolygon.PolyType.tClosedPolyline);
 	                        view.Document.ToolStack.Push(tcreate, true);
 	                    }
 	                }

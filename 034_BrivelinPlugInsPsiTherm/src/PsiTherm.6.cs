@@ -256,7 +256,7 @@ namespace Brivelin.PlugIns.PsiTherm
     private void OnToolChangeMaterial(IView view, Guid id)
     {
       pushTool(view, v => new ToolChangeMaterial(v.ViewMap, v.Document, v.ActiveFoil,
-        Strings.strEditMaterialTrans, Tool.ExclusiveMode.Nestable));
+        Strings.strEditMaterialTrans, Tool.ExclusiveMode.None));
     }
 
     private static void OnNoOpCommand(IView view, Guid id)
@@ -296,7 +296,7 @@ namespace Brivelin.PlugIns.PsiTherm
           return;
         }
 
-        Tool tool = new ToolModule(symbol, view.Document, view.ActiveFoil, Strings.strModuleInsert, Tool.ExclusiveMode.Nestable);
+        Tool tool = new ToolModule(symbol, view.Document, view.ActiveFoil, Strings.strModuleInsert, Tool.ExclusiveMode.None);
         view.Document.ToolStack.Push(tool, true);
       }
       catch (Exception err)

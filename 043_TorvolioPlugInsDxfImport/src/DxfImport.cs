@@ -263,7 +263,7 @@ namespace Torvolio.PlugIns.DxfImport
                 return;
             // The user places the symbol interactively; Push hands the tool to the document's tool
             // stack.
-            Tool tool = new ToolPlaceSymbol(symbol, document, foil, symbol.GetTypeName(TypeNameCase.Singular), Tool.ExclusiveMode.Exclusive);
+            Tool tool = new ToolPlaceSymbol(symbol, document, foil, symbol.GetTypeName(TypeNameCase.Singular), Tool.ExclusiveMode.DialogsOnly);
             document.ToolStack.Push(tool, true);
         }
     }
@@ -475,7 +475,7 @@ namespace Torvolio.PlugIns.DxfImport
     {
         private readonly BaseObject objectToScale;
         public ScaleDrawingTool(BaseObject objectToScale, string undoText) :
-        base(objectToScale.Document, objectToScale.Foil, undoText, null, ExclusiveMode.Exclusive, false)
+        base(objectToScale.Document, objectToScale.Foil, undoText, null, ExclusiveMode.DialogsOnly, false)
         {
             restrictToWorkingPlane = false;
             this.objectToScale = objectToScale;

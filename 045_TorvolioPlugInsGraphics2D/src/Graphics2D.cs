@@ -779,7 +779,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             Tool tool = new LinePathTool(activeView.Document, activeView.ActiveFoil,
                 ResourceHelper.GetString("strLinePath"),
-                 ToolPolygon.PolyType.Open);
+                 ToolPolygon.PolyType.Opened);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -797,7 +797,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // This takes the document and foil from Application rather than from activeView,
             // unlike the other shape handlers.
             var tool = new ToolArrowAngled(Application.ActiveDocument, Application.ActiveFoil,
-                ResourceHelper.GetString("ArrowAngled"), null, Tool.ExclusiveMode.Exclusive, 3);
+                ResourceHelper.GetString("ArrowAngled"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -812,7 +812,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             var tool = new ToolArrow(Application.ActiveDocument, Application.ActiveFoil,
-                ResourceHelper.GetString("Arrow"), null, Tool.ExclusiveMode.Exclusive);
+                ResourceHelper.GetString("Arrow"), null, Tool.ExclusiveMode.IGNORE_OTHERS);
             activeView.Document.ToolStack.Push(tool);
         }
 
@@ -823,7 +823,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Circle by centre takes 2 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.Exclusive, 2,
+                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
                 ToolCircle.CircleType.CenterRadius, false);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -835,7 +835,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Circle by diameter takes 2 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.Exclusive, 2,
+                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
                 ToolCircle.CircleType.CenterDiameter, false);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -847,7 +847,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Circle through three points takes 3 points.
             Tool tool = new CircleTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.Exclusive, 3,
+                        ResourceHelper.GetString("strCircle"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
                 ToolCircle.CircleType.ThreePointsToCircle, false);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -881,7 +881,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Ellipse by centre takes 2 points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
-                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.Exclusive, 2,
+                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
                 ToolEllipse.EllipseType.CenterPosition, false);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -894,7 +894,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // This handler is wired to the "three points" entry and uses Diameter2PntsTool with 3
             // points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
-                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.Exclusive, 3,
+                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
                 ToolEllipse.EllipseType.CenterScaleAngle, false);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -906,7 +906,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // Ellipse by diameter takes 2 points.
             Tool tool = new EllipseTool(activeView.Document, activeView.ActiveFoil,
-                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.Exclusive, 2,
+                ResourceHelper.GetString("strEllipse"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 2,
                 ToolEllipse.EllipseType.CornerToCorner, false);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -918,7 +918,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // All three arc tools take 3 points.
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.Exclusive, 3,
+                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
                 ToolArc.ArcType.ThreePoints);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -929,7 +929,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.Exclusive, 3,
+                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
                 ToolArc.ArcType.ThreePointsRadius);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -940,7 +940,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             Tool tool = new ArcTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.Exclusive, 3,
+                        ResourceHelper.GetString("strArc"), null, Tool.ExclusiveMode.IGNORE_OTHERS, 3,
                 ToolArc.ArcType.ThreePointsDiameter);
             activeView.Document.ToolStack.Push(tool);
         }
@@ -962,7 +962,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 return;
 
             Tool tool = new PolyTool(activeView.Document, activeView.ActiveFoil,
-                        ResourceHelper.GetString("strPoly"), ToolPolygon.PolyType.Open);
+                        ResourceHelper.GetString("strPoly"), ToolPolygon.PolyType.Opened);
             activeView.Document.ToolStack.Push(tool);
         }
 

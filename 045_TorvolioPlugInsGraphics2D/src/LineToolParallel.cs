@@ -22,7 +22,7 @@ namespace Torvolio.PlugIns.Graphics2D
     private Line2 parallelLine = new Line2();
 
     public LineToolParallel(Document doc, BFoil foil)
-      : base(doc, foil, ResourceHelper.GetString("strLine"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Exclusive, false)
+      : base(doc, foil, ResourceHelper.GetString("strLine"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Normal, false)
     {
       this.restrictToWorkingPlane = false;
       this.properties = (Line2DProperties) Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof (BaseLine), 0);

@@ -15,7 +15,7 @@ namespace Torvolio.PlugIns.Graphics2D
     private readonly Point2DProperties properties;
 
     public PointTool(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Normal)
     {
       this.restrictToWorkingPlane = false;
       // Reuses the shared default properties for BasePoint when registered; otherwise a private

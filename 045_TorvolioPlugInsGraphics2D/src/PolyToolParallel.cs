@@ -23,7 +23,7 @@ namespace Torvolio.PlugIns.Graphics2D
     private Poly2 parallelPoly = new Poly2();
 
     public PolyToolParallel(Document doc, BFoil foil)
-      : base(doc, foil, ResourceHelper.GetString("strPoly"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Exclusive, PolyType.Polygon)
+      : base(doc, foil, ResourceHelper.GetString("strPoly"), (Torvolio.CyCore.Cursors.Cursor) null, Tool.ExclusiveMode.Normal, PolyType.Filled)
     {
       this.restrictToWorkingPlane = false;
       // Reuses the shared default properties for BasePoly when registered; otherwise falls back to

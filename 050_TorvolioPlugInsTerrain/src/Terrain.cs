@@ -693,7 +693,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementBedToolPolygon"),
 													null,
-													Tool.ExclusiveMode.Exclusive);
+													Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -706,7 +706,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementPathToolPolygon"),
 													null,
-													Tool.ExclusiveMode.Exclusive);
+													Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -718,7 +718,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementPathToolPolygon"),
 													null,
-													Tool.ExclusiveMode.Exclusive);
+													Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -731,7 +731,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainElementTerraceToolPolygon"),
 														null,
-														Tool.ExclusiveMode.Exclusive);
+														Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -744,7 +744,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementWaterToolPolygon"),
 													null,
-													Tool.ExclusiveMode.Exclusive);
+													Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -755,7 +755,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainElementRiverToolPolygon"),
 													null,
-													Tool.ExclusiveMode.Exclusive);
+													Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -766,7 +766,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("strToolSpline"),
 													null,
-													Tool.ExclusiveMode.Exclusive);
+													Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -781,7 +781,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormHillToolRect"),
 														null,
-														Tool.ExclusiveMode.Exclusive);
+														Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -793,7 +793,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormHollowToolRect"),
 														null,
-														Tool.ExclusiveMode.Exclusive);
+														Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -805,7 +805,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormPlateauToolRect"),
 														null,
-														Tool.ExclusiveMode.Exclusive);
+														Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -817,7 +817,7 @@ namespace Torvolio.Plugins.Terrain
 													view.ActiveFoil,
 													ResourceHelper.GetString("TerrainFormBankToolLine"),
 													null,
-													Tool.ExclusiveMode.Exclusive);
+													Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -829,7 +829,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormDrainToolLine"),
 														null,
-														Tool.ExclusiveMode.Exclusive);
+														Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -841,7 +841,7 @@ namespace Torvolio.Plugins.Terrain
 														view.ActiveFoil,
 														ResourceHelper.GetString("TerrainFormSlopeToolRect"),
 														null,
-														Tool.ExclusiveMode.Exclusive);
+														Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -856,7 +856,7 @@ namespace Torvolio.Plugins.Terrain
 																view.ActiveFoil,
 																ResourceHelper.GetString("TerrainContoursHow1"),
 																null,
-																Tool.ExclusiveMode.Exclusive);
+																Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -870,7 +870,7 @@ namespace Torvolio.Plugins.Terrain
 																view.ActiveFoil,
 																ResourceHelper.GetString("TerrainContoursHow1"),
 																null,
-																Tool.ExclusiveMode.Exclusive);
+																Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 
@@ -885,7 +885,7 @@ namespace Torvolio.Plugins.Terrain
 						view.ActiveFoil,
 						ResourceHelper.GetString("TerrainElementsHow4"),
 						null,
-						Tool.ExclusiveMode.Exclusive
+						Tool.ExclusiveMode.HIGHLIGHT
 						);
 			view.Document.ToolStack.Push(tool, true);
 			// The ToolChoosePlane created here is never pushed or stored. Only its constructor's
@@ -899,7 +899,7 @@ namespace Torvolio.Plugins.Terrain
 												 view.ActiveFoil,
 												 ResourceHelper.GetString("strEstateToolSpline"),
 												 null,
-												 Tool.ExclusiveMode.Exclusive);
+												 Tool.ExclusiveMode.HIGHLIGHT);
 			view.Document.ToolStack.Push(tool, true);
 		}
 		//
@@ -915,7 +915,7 @@ namespace Torvolio.Plugins.Terrain
 												 view.ActiveFoil,
 												 ResourceHelper.GetString("TerrainFormToolRect"),
 												 null,
-												 Tool.ExclusiveMode.Exclusive);
+												 Tool.ExclusiveMode.HIGHLIGHT);
 
 			view.Document.ToolStack.Push(tool, true);
 		}

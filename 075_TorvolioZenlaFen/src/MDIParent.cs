@@ -452,7 +452,7 @@ namespace Torvolio.ZenlaFen
                                 /// ... then create the tool
                                 Torvolio.CyCore.Tools.Tool tool = new Torvolio.CyCore.Tools.ToolPlaceObject(meshObject, activeView.Document,
                                     activeView.ActiveFoil, Torvolio.ZenlaFen.ResourceHelper.GetString("strMeshObjectSingular"),
-                                    Torvolio.CyCore.Tools.Tool.ExclusiveMode.Exclusive);
+                                    Torvolio.CyCore.Tools.Tool.ExclusiveMode.Both);
 
                                 /// then push the tool onto the object's tool stack
                                 activeView.Document.ToolStack.Push(tool, true);

@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		{
 			this.settings = settings;
 			// The tool always runs exclusively, whatever exclusiveMode was passed in.
-			exclusivityMode = ExclusiveMode.Exclusive;
+			exclusivityMode = ExclusiveMode.eFull;
 			BFoilAEC bFoilAEC = this.foil as BFoilAEC;
 			startViewMap = viewMap;
 			if (bFoilAEC != null)

@@ -100,7 +100,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
         public WindowConstructionTool(Document doc, BFoil foil, InsertionDirection insertionDir)
             : base(doc, foil, ResourceHelper.GetString("strWindowConstruction"), 
-            null, ExclusiveMode.Exclusive,
+            null, ExclusiveMode.Active,
                 1, insertionDir)
         {
             adjustAtObjectFlags = SnapOnObjectFlags.Vertex;

@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// <param name="doc">Aktuelles aktives Dokument</param>
         /// <param name="foil">Aktuelle aktive Ebene im aktuellen Dokument</param>
         public DoorTool(Document doc, BFoil foil)
-            : base(doc, foil, ResourceHelper.GetString("strDoor"), null, ExclusiveMode.Exclusive, 1, InsertionDirection.Nearest)
+            : base(doc, foil, ResourceHelper.GetString("strDoor"), null, ExclusiveMode.UserActionExclusiveMoves, 1, InsertionDirection.Nearest)
         {
             adjustAtObjectFlags = SnapOnObjectFlags.Edge;
             // Selecting a door tool while a single measure-line provider is selected would keep

@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// </summary>
 		public HoleToolPolygon(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode,
 			HoleType holeType)
-			: base(doc, foil, undoText, cursor, exclusiveMode, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Polygon)
+			: base(doc, foil, undoText, cursor, exclusiveMode, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Contour)
 		{
 			// Points must be allowed off the working plane so they can lie on walls and ceilings.
 			restrictToWorkingPlane = false;

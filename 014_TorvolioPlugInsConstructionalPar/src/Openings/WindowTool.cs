@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// <param name="foil">Die Foil auf die das Objekt erstellt wird.</param>
         /// <param name="insertionDir">The insertion direction of the window.</param>
         public WindowTool (Document doc,BFoil foil, InsertionDirection insertionDir):
-            base(doc,foil,ResourceHelper.GetString("strWindow"),null,ExclusiveMode.Exclusive,1,insertionDir)
+            base(doc,foil,ResourceHelper.GetString("strWindow"),null,ExclusiveMode.normal,1,insertionDir)
         {		
            
             // A single selected object that shows measure lines is deselected, presumably so its

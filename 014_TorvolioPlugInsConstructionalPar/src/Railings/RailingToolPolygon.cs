@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 	    #region Construction
 
 	    public RailingToolPolygon( Document doc, BFoil foil, bool closedPoly )
-		: base( doc, foil, Strings.strHandrail, default( Torvolio.CyCore.Cursors.Cursor ), ExclusiveMode.Exclusive, closedPoly ? PolyType.Closed : PolyType.Open )
+		: base( doc, foil, Strings.strHandrail, default( Torvolio.CyCore.Cursors.Cursor ), ExclusiveMode.On, closedPoly ? PolyType.Closed : PolyType.Open )
 		{
 		restrictToWorkingPlane = true;
 

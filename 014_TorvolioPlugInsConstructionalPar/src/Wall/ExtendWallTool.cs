@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public ExtendWallTool(Document doc, BFoil foil, string undoText, bool showOptionsControl)
             : base(doc, foil, undoText, ChooseType.Wall)
         {
-            exclusivityMode = ExclusiveMode.Exclusive;
+            exclusivityMode = ExclusiveMode.Single;
             hasToolControlHint = showOptionsControl;
             // Swaps the generic choose-object constraint for the extend-wall one so snapping
             // follows the extend rules.

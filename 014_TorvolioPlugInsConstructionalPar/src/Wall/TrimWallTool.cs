@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public TrimWallTool(Document doc, BFoil foil, string undoText)
           : base(doc, foil, undoText, ChooseWallTool.ChooseType.Wall)
         {
-            exclusivityMode = Tool.ExclusiveMode.Exclusive;
+            exclusivityMode = Tool.ExclusiveMode.ExclusivePrim;
             // The cast is safe even when the top entry is another constraint type; only a
             // choose-object constraint is removed.
             if((ToolConstraintStack.Peek() as ToolConstraintChooseObject) != null) ToolConstraintStack.Pop();

@@ -636,7 +636,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 return;
             }
-            NumInputWallTool numInputWallTool = new NumInputWallTool(document, foil, null, null, Tool.ExclusiveMode.Exclusive, this);
+            NumInputWallTool numInputWallTool = new NumInputWallTool(document, foil, null, null, Tool.ExclusiveMode.MODAL, this);
             ToolStack toolStack = document.ToolStack;
             if (toolStack != null)
             {

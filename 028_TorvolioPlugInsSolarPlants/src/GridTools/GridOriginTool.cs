@@ -50,14 +50,14 @@ namespace GridTools
         private Vector3 dirYOld = new Vector3(Vector3.unitY);
 
         public GridOriginTool(Document doc, BFoil foil, eCursorGridOriginType type) :
-            base(doc, foil, Strings.strToolSetOrigin, null, Tool.ExclusiveMode.Exclusive)
+            base(doc, foil, Strings.strToolSetOrigin, null, Tool.ExclusiveMode.None)
         {
             restrictToWorkingPlane = false;
             cursorType = type;
         }
 
         public GridOriginTool(Document doc, BFoil foil, eCursorGridOriginType type, string undoText) :
-            base(doc, foil, undoText, null, Tool.ExclusiveMode.Exclusive)
+            base(doc, foil, undoText, null, Tool.ExclusiveMode.None)
         {
             restrictToWorkingPlane = false;
             cursorType = type;

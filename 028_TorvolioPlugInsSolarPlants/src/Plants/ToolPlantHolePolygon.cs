@@ -23,7 +23,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     #region COnstructors
 
     public ToolPlantHolePolygon(Document doc, BFoil foil) :
-      base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Exclusive, PolyType.Polygon)
+      base(doc, foil, Torvolio.PlugIns.SolarPlants.Resources.Strings.strSolarPlantHoleToolName, null, ExclusiveMode.Document, PolyType.Endless)
     {
       restrictToWorkingPlane = false;
     }

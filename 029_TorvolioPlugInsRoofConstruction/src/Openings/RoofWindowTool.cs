@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 		/// <param name="doc"></param>
 		/// <param name="foil"></param>
 		public RoofWindowTool(Document doc, BFoil foil)
-			: base( doc, foil, ResourceHelper.GetString("strRoofWindow"), null, ExclusiveMode.Exclusive, 1)
+			: base( doc, foil, ResourceHelper.GetString("strRoofWindow"), null, ExclusiveMode.SelectRequested, 1)
 		{
 			this.adjustAtObjectFlags = SnapOnObjectFlags.Object;
 		}

@@ -246,7 +246,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         /// Creates a new tool.
         /// </summary>
         public ToolCreateContour(Document doc, BFoil foil, BaseObject sourceObject)
-            : base(doc, foil, null, null, ExclusiveMode.Exclusive)
+            : base(doc, foil, null, null, ExclusiveMode.SingleShot)
         {
 			// Only perform this tool within a 2D-view.
 			restrictToStartViewMap=true;

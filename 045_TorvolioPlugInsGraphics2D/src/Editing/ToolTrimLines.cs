@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     #region ctor
 
     public ToolTrimLines(Document doc, BFoil foil, BaseObject sourceObject)
-      : base(doc, foil, null, null, ExclusiveMode.Exclusive)
+      : base(doc, foil, null, null, ExclusiveMode.Commanded)
     {
       restrictToWorkingPlane = false;
       restrictToStartViewMap = true;

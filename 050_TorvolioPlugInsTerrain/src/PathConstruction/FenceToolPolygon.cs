@@ -117,7 +117,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                  foil,
                  ResourceHelper.GetString("strInsertOuterWall"),
                  null,
-                 ExclusiveMode.Exclusive,
+                 ExclusiveMode.ByType,
                  (closedPoly ? PolyType.Closed : PolyType.Open))
 
         {

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         /// while drawing. The property list always gets at least one OuterWallProperties, so later
         /// casts find one.
         /// </summary>
-        public OuterWallTool(Document doc, BFoil foil, bool closedPoly, bool showParamDialog) : base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, ExclusiveMode.NonExclusive, closedPoly ? PolyType.Closed : PolyType.Linestrip)
+        public OuterWallTool(Document doc, BFoil foil, bool closedPoly, bool showParamDialog) : base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, ExclusiveMode.NonExclusive, closedPoly ? PolyType.Regular : PolyType.Linestrip)
         {
             this.preSetProfile = showParamDialog;
             this.adjustAtObjectFlags = SnapOnObjectFlags.All;

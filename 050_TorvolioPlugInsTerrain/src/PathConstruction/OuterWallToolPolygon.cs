@@ -26,7 +26,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     {
         private readonly BasePropertiesCollList basePropertiesList;
 
-        public OuterWallToolPolygon(Document doc, BFoil foil, string undoText, CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Closed)
+        public OuterWallToolPolygon(Document doc, BFoil foil, string undoText, CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode) : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Regular)
         {
             base.restrictToWorkingPlane = false;
             this.basePropertiesList = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BEstate), 0);

@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		#region Constructors
 
 		public OuterWallToolSpline(Document doc, BFoil foil)
-			: base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Polyline)
+			: base(doc, foil, ResourceHelper.GetString("strInsertOuterWall"), null, Tool.ExclusiveMode.WindowsMouseEvents, ToolPolygon.PolyType.Polyline)
 		{
 			// Reuses the OuterWall properties already registered, so the wall gets the settings
 			// last edited; only when none exist are fresh defaults read.

@@ -62,7 +62,7 @@ namespace Torvolio.CyCore.Tools
 			ActiveToolExclusive,
 			// named by the surface editor
 			Edit,
-			// named by the plug-ins' tools, each its own (the tool stack aborts only Exclusive tools)
+			// named by the plug-ins' tools, each its own (the tool stack aborts the exclusive ones, ToolStack.IsExclusive)
 			ConstraintsAndSnap,
 			DoNotKillFormerTool,
 			emNone,
@@ -74,6 +74,17 @@ namespace Torvolio.CyCore.Tools
 			NotExclusive,
 			Off,
 			Without,
+			Restricted, HIGHLIGHT, IGNORE_OTHERS, Nonexclusive, standard, Success, Normal, Foundation, ExclusiveOfRZ,
+			DialogsOnly, normal, loop, eFull, disableAll, With, WindowsMouseEvents, UserActionExclusiveMoves, SingleShot,
+			Single, SelectRequested, On, MODAL, ExclusiveToSplines, ExclusivePrim, ExclusiveCooperative, Document,
+			Commanded, ByType, Both, Active,
+			// 003_TorvolioZenlaFen/src/MDIParent.10.cs places the point-of-view and material editing tools with
+			// NO_EXCLUSIVE where its twin 002_BrivelinZenlaFen/src/MDIParent.Events.cs places them with Exclusive.
+			NO_EXCLUSIVE = Exclusive,
+			// 013_TorvolioPlugInsStairConstruction/src/StairConstruction.cs starts the stair tools with
+			// ToolCapsulesAllOtherTools where its twin 008_TorvolioPlugInsStairConstruction/src/StairConstruction.cs
+			// starts them with Normal.
+			ToolCapsulesAllOtherTools = Normal,
 		}
 
 		/// <summary>

@@ -29,7 +29,8 @@ namespace Torvolio.CyCore.Tools
 			OpenPoly,
 			POLY,
 			ptPolygon,
-			Whole
+			Whole,
+			Contour, Endless, Poly, tClosedPolyline, Lines, Rect, open, Opened, Filled, Regular, Half
 		}
 
 		protected Poly3 poly;
@@ -83,7 +84,18 @@ namespace Torvolio.CyCore.Tools
 
 		protected bool IsClosedType
 		{
-			get { return this.polyType == PolyType.Polygon || this.polyType == PolyType.Closed || this.polyType == PolyType.Concave; }
+			get
+			{
+				switch (this.polyType)
+				{
+					case PolyType.Polygon: case PolyType.Closed: case PolyType.Concave:
+					case PolyType.Contour: case PolyType.Endless: case PolyType.Poly: case PolyType.tClosedPolyline:
+					case PolyType.Rect: case PolyType.Filled: case PolyType.Regular:
+						return true;
+					default:
+						return false;
+				}
+			}
 		}
 
 		/// <summary>

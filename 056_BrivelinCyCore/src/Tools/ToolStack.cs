@@ -68,7 +68,7 @@ namespace Torvolio.CyCore.Tools
 				throw new BaseArgumentNullException("tool");
 			}
 
-			if (abortExclusive && tool.ExclusivityMode == Tool.ExclusiveMode.Exclusive && this.waiting != this.Peek())
+			if (abortExclusive && IsExclusive(tool.ExclusivityMode) && this.waiting != this.Peek())
 			{
 				this.AbortAllTools();
 			}
@@ -82,6 +82,29 @@ namespace Torvolio.CyCore.Tools
 
 			this.tools.Add(tool);
 			tool.OnActivate();
+		}
+
+		/// <summary>
+		/// Exclusive and the modes under which the tools are started to run alone (the other modes nest).
+		/// </summary>
+		private static bool IsExclusive(Tool.ExclusiveMode mode)
+		{
+			switch (mode)
+			{
+				case Tool.ExclusiveMode.Exclusive: case Tool.ExclusiveMode.Restricted: case Tool.ExclusiveMode.HIGHLIGHT:
+				case Tool.ExclusiveMode.IGNORE_OTHERS: case Tool.ExclusiveMode.standard: case Tool.ExclusiveMode.Success:
+				case Tool.ExclusiveMode.Normal: case Tool.ExclusiveMode.Foundation: case Tool.ExclusiveMode.ExclusiveOfRZ:
+				case Tool.ExclusiveMode.DialogsOnly: case Tool.ExclusiveMode.normal: case Tool.ExclusiveMode.loop:
+				case Tool.ExclusiveMode.eFull: case Tool.ExclusiveMode.disableAll: case Tool.ExclusiveMode.With:
+				case Tool.ExclusiveMode.WindowsMouseEvents: case Tool.ExclusiveMode.UserActionExclusiveMoves:
+				case Tool.ExclusiveMode.SingleShot: case Tool.ExclusiveMode.Single: case Tool.ExclusiveMode.SelectRequested:
+				case Tool.ExclusiveMode.On: case Tool.ExclusiveMode.MODAL: case Tool.ExclusiveMode.ExclusiveToSplines:
+				case Tool.ExclusiveMode.ExclusivePrim: case Tool.ExclusiveMode.Document: case Tool.ExclusiveMode.Commanded:
+				case Tool.ExclusiveMode.ByType: case Tool.ExclusiveMode.Both: case Tool.ExclusiveMode.Active:
+					return true;
+				default:
+					return false;
+			}
 		}
 
 		/// <summary>

@@ -36,7 +36,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         /// <param name="subject">First operand, may be null</param>
         public BooleanTool(Document doc, BFoil foil, BooleanOperation booleanOperation, BaseSolidConstruction subject) : base(doc, foil, GetUndoText(booleanOperation))
         {
-            exclusivityMode = ExclusiveMode.Exclusive;
+            exclusivityMode = ExclusiveMode.ExclusiveToSplines;
             operation = booleanOperation;
             // Merge may collect many operands, so the list starts with room for 8; other
             // operations take a single second operand.

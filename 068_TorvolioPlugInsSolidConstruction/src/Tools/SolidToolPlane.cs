@@ -16,7 +16,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolPlane (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, bool verticalToViewPlane)
       : base (doc, foil, SolidConstruction.GetString (Torvolio.CySolid.Csg.PrimitiveType.Plane), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Open)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Half)
     {
       this.restrictToWorkingPlane = false;
       this.verticalToViewPlane = verticalToViewPlane;

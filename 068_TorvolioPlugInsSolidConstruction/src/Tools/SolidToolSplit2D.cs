@@ -11,7 +11,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     public SolidToolSplit2D (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, Torvolio.CaltaRa.Elements.BaseSolidConstruction subject)
       : base (doc, foil, ResourceHelper.GetString ("strEditObjectsSplit"), null,
-              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Open)
+              Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity, Torvolio.CyCore.Tools.ToolPolygon.PolyType.Half)
     {
       this.restrictToWorkingPlane = false;
       this.restrictToStartViewMap = true;

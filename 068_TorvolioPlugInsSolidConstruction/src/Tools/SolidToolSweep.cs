@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     public SolidToolSweep (Torvolio.CyCore.Document doc, Torvolio.CyCore.BFoil foil, bool closedPoly)
       : base (doc, foil, SolidConstruction.GetString (PrimitiveType.Sweep), null,
               Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity,
-              closedPoly ? PolyType.Closed : PolyType.Whole)
+              closedPoly ? PolyType.Half : PolyType.Whole)
     {
       this.adjustAtObjectFlags = Torvolio.CyCore.Tools.Tool.SnapOnObjectFlags.All;
       this.restrictToWorkingPlane = false;

@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaHolePolygon(Document doc, BFoil foil)
-            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Exclusive, PolyType.Line)
+            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Success, PolyType.Line)
         {
             // The hole follows the plane of the area's contour, which is set in OnDataReceived,
             // and not the working plane.

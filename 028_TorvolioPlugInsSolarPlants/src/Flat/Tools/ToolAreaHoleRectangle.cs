@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaHoleRectangle(Document doc, BFoil foil)
-            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Exclusive, 2, RectType.Rectangle2Point)
+            : base(doc, foil, Strings.strToolAreaHole, null, ExclusiveMode.Success, 2, RectType.Rectangle2Point)
         {
             restrictToWorkingPlane = false;
         }

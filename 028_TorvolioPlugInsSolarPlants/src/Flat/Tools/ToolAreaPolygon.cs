@@ -35,7 +35,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaPolygon(Document doc, BFoil foil)
-            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Exclusive, PolyType.Line)
+            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Success, PolyType.Line)
         {
             restrictToWorkingPlane = false;
             mProperties = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolarArea));

@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         #region Constructors
 
         public ToolAreaRectangle(Document doc, BFoil foil)
-            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Exclusive, 2, RectType.Rectangle2Point)
+            : base(doc, foil, Resources.Strings.strSolarAreaSingular, null, ExclusiveMode.Success, 2, RectType.Rectangle2Point)
         {
             restrictToWorkingPlane = false;
             mProperties = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseSolarArea));

@@ -80,7 +80,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             : base(doc, foil, undoText, cursor, exclusiveMode, 3)
         {
             // All other tools are disabled while this one collects its three points.
-            this.exclusivityMode = Tool.ExclusiveMode.Exclusive;
+            this.exclusivityMode = Tool.ExclusiveMode.disableAll;
             SnapDynamicReferenceLines = false;
             snapTypes.Add(typeof(SuperElementPoly));
             snapTypes.Add(typeof(SuperElementRect));

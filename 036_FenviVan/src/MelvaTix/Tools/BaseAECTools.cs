@@ -77,7 +77,7 @@ namespace FenviVan.MelvaTix.Tools
               foil,
               undoText,
               cursor,
-              Tool.ExclusiveMode.Nestable)
+              Tool.ExclusiveMode.ExclusiveCooperative)
 
         {
             // A null list leaves selObjTypeList null, which SnapBeamComponents reads as "accept

@@ -31,8 +31,8 @@ namespace FenviVan.MelvaTix.Tools
             foil,
             undoText,
             cursor, 
-            Tool.ExclusiveMode.Nestable,
-            ToolPolygon.PolyType.Polygon)
+            Tool.ExclusiveMode.None,
+            ToolPolygon.PolyType.Rect)
         {
             // Clearing the reference plane makes the first pick choose the plane instead of using
             // a preset one.

@@ -67,7 +67,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
         #region Constructors
         public ToolBeamBase(Document doc, BFoil foil, String undoText,
             Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
-            : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Polyline)
+            : base(doc, foil, undoText, cursor, exclusiveMode, ToolPolygon.PolyType.Lines)
         {
             this.mProperties = (AECProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseNcBeam), 0, typeof(BaseNcBeamProperties));
             this.mBeamProperties = this.mProperties as BaseNcBeamProperties;

@@ -629,7 +629,7 @@ namespace Torvolio.PlugIns.StartWizard
                         Application.ActiveFoil,
                         string.Empty,
                         null,
-                        Tool.ExclusiveMode.Nestable,
+                        Tool.ExclusiveMode.Normal,
                         newPlanData,
                         newStoryData,
                         newRoofData,

@@ -73,7 +73,7 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolRoofHolesBase(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.loop, ToolPolygon.PolyType.open)
     {
       this.restrictToWorkingPlane = false;
       // Shared default opening properties are used when they exist. Otherwise fresh defaults are
@@ -221,7 +221,7 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofsInDifferentFoils(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
       this.flags = Tool.ToolFlags.DoneByEnter;
       this._cntMaxRoofs = cntMaxFaces;
@@ -282,7 +282,7 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofs(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
       this.flags = Tool.ToolFlags.DoneByEnter;
       this._cntMaxRoofs = cntMaxFaces;
@@ -343,7 +343,7 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofSurfaces(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
       this.flags = Tool.ToolFlags.DoneByEnter;
       this._cntMaxFaces = cntMaxFaces;
@@ -433,7 +433,7 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolRoofVerge(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
       this.flags = Tool.ToolFlags.DoneByEnter;
       this._roofDraggProperties = (RoofDraggMainProperties) Application.BaseProps.FindBaseProperties(typeof (RoofDraggMainProperties), 0);

@@ -68,7 +68,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                                 BaseWall theWall, Vector3 wallStartPoint) :
             base(doc, foil, undoText, ChooseType.Wall)
         {
-            this.exclusivityMode = ExclusiveMode.Exclusive;
+            this.exclusivityMode = ExclusiveMode.With;
             this.showOptionsControl = showOptionsControl;
 
             // The choose-object constraint is swapped for one that only admits points while no
