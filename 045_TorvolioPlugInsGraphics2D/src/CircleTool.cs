@@ -37,7 +37,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 			// Snapping on objects is limited to the middle and nTile positions.
 			AdjustAtObjectFlags = (Tool.SnapOnObjectFlags)
-				(Tool.SnapOnObjectFlags.Edge | Tool.SnapOnObjectFlags.Edge);
+				(Tool.SnapOnObjectFlags.Middle | Tool.SnapOnObjectFlags.nTile);
 
             m_Filled2DProperties =
                 (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(BaseCircle), 0);

@@ -22,7 +22,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			: base(doc, foil, undoText, null, ExclusiveMode.None, nPoints, rectType)
 		{
 			restrictToWorkingPlane = false;
-			adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Edge;
+			adjustAtObjectFlags = SnapOnObjectFlags.VertPoints | SnapOnObjectFlags.SegmentOrEdgePoints;
 			filledProps = (Filled2DProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseRect), 0);
 			// Falls back to filled-only defaults if no properties are registered for BaseRect.
 			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BaseRect), 0, Filled2DType.Rectangle);

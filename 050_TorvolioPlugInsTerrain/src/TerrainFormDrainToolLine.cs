@@ -27,7 +27,7 @@ namespace Torvolio.Plugins.Terrain
             if (cursor == null)
                 this.cursor = new TerrainFormDrainCursor(this);
 
-            adjustAtObjectFlags = SnapOnObjectFlags.Edge;
+            adjustAtObjectFlags = SnapOnObjectFlags.Sides;
             // The stored TerrainFormDrain properties at index 0 are reused and changed in place;
             // only when none are stored does a fresh set with defaults get created.
             Props = (TerrainFormDrainProperties)Application.BaseProps.FindBaseProperties(typeof(TerrainFormDrain), 0);

@@ -147,7 +147,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
     }
 
     // allow snapping at:
-    this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
+    this.adjustAtObjectFlags = SnapOnObjectFlags.PolygonPoint;
 
     // The fixed corner is transferred after the cursor setup, so the user supplies only the
     // opposite corner.

@@ -35,7 +35,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         public ChimneyTool(Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor, ExclusiveMode exclusiveMode)
             : base(doc, foil, undoText, cursor, exclusiveMode)
         {
-            adjustAtObjectFlags = SnapOnObjectFlags.Object;
+            adjustAtObjectFlags = SnapOnObjectFlags.UprightObject;
             
             BasePropertiesCollList baseProperties = CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseChimney));
 

@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       : base(doc, foil, undoText, (Torvolio.CyCore.Cursors.Cursor) null, exclusiveMode, 2, ToolRectangle.RectType.Unconstrained)
     {
       // Snapping takes in both the inside and the rim of existing boxes.
-      this.adjustAtObjectFlags = Tool.SnapOnObjectFlags.Face | Tool.SnapOnObjectFlags.Edge;
+      this.adjustAtObjectFlags = Tool.SnapOnObjectFlags.BoxInterior | Tool.SnapOnObjectFlags.BoxRim;
       this.basePropertiesList = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof (BaseFoundation), 0);
       if (this.basePropertiesList.Count == 0)
       {

@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             null, ExclusiveMode.Active,
                 1, insertionDir)
         {
-            adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
+            adjustAtObjectFlags = SnapOnObjectFlags.RepresentantPoint;
         }
 
         #endregion

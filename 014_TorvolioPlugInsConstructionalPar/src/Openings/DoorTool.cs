@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         public DoorTool(Document doc, BFoil foil)
             : base(doc, foil, ResourceHelper.GetString("strDoor"), null, ExclusiveMode.UserActionExclusiveMoves, 1, InsertionDirection.Nearest)
         {
-            adjustAtObjectFlags = SnapOnObjectFlags.Edge;
+            adjustAtObjectFlags = SnapOnObjectFlags.Measure;
             // Selecting a door tool while a single measure-line provider is selected would keep
             // its measure lines showing, so that selection is cleared first.
             if (document.SelectedObjects.Count == 1 && document.SelectedObjects[0] is IShowMeasureLinesProvider)

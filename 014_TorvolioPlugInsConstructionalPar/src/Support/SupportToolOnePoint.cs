@@ -29,7 +29,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 		public SupportToolOnePoint( Document doc, BFoil foil, string undoText, Cursor cursor, ExclusiveMode exclusiveMode )
 			: base( doc, foil, undoText, null, exclusiveMode )
 		{
-			this.adjustAtObjectFlags = SnapOnObjectFlags.Edge;
+			this.adjustAtObjectFlags = SnapOnObjectFlags.SnapPointOnPolys;
 
 			// use dynamic visualization cursor
 			this.cursor = new CursorStandard( this, CursorStandard.CursorType.CrossWire );

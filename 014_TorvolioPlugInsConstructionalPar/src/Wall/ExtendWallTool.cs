@@ -196,7 +196,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     }
                 }
                 // From now on snapping targets only start and end points of objects.
-                adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Vertex;
+                adjustAtObjectFlags = SnapOnObjectFlags.StartPoint | SnapOnObjectFlags.EndPoint;
                 return Result.GoOn;
             }
             // Im Nachhinein neuer Endpunkt für die Wand

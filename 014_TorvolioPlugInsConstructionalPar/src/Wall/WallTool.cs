@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             disableCoordinateConstruction = freezeInput;
             if (cursorType == CursorType.TwoPointsSequenced || freezeInput)
 			{
-				this.flags |= Tool.ToolFlags.DoneByEnter;
+				this.flags |= Tool.ToolFlags.CONTEXT_HELP_ENABLED;
 				if (!numericRefinish)
 				{
 					if (!parallel)

@@ -28,7 +28,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 		public RoofWindowTool(Document doc, BFoil foil)
 			: base( doc, foil, ResourceHelper.GetString("strRoofWindow"), null, ExclusiveMode.SelectRequested, 1)
 		{
-			this.adjustAtObjectFlags = SnapOnObjectFlags.Object;
+			this.adjustAtObjectFlags = SnapOnObjectFlags.Openings;
 		}
 
 		/// <summary>

@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
             _PathPlaneType = pathPlaneType;
 
-            adjustAtObjectFlags = SnapOnObjectFlags.Edge;
+            adjustAtObjectFlags = SnapOnObjectFlags.Wall;
 
             leaveCursor = m_LeaveCursor;
 

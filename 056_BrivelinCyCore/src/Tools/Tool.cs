@@ -52,7 +52,17 @@ namespace Torvolio.CyCore.Tools
 			DoneByEnter = 0x01,
 			NoPointConstruction = 0x02,
 			ProcessingMouseWheel = 0x04,
-			PermanentOptionsControl = 0x08
+			PermanentOptionsControl = 0x08,
+			// named by the tools of the parts, each its own
+			CONTEXT_HELP_ENABLED = 0x10,
+			selectTool = 0x20,
+			Restricted = 0x40,
+			enableUndoRedo = 0x80,
+			AllowInDraw = 0x100,
+			autoTransferPoint = 0x200,
+			autoRedraw = 0x400,
+			ReceivesMouseMove = 0x800,
+			RecurringToolOff = 0x1000
 		}
 
 		public enum ExclusiveMode
@@ -103,7 +113,25 @@ namespace Torvolio.CyCore.Tools
 			Face = 0x04,
 			/// <summary>The object itself (a hit that is none of the above).</summary>
 			Object = 0x08,
-			All = Vertex | Edge | Face | Object
+			All = Vertex | Edge | Face | Object,
+			// named by the tools of the parts, each its own (KeepSnapsOnObject takes each as a kind of hit)
+			UprightObject = 0x10,
+			BoxRim = 0x20,
+			BoxInterior = 0x40,
+			RepresentantPoint = 0x80,
+			Measure = 0x100,
+			SnapPointOnPolys = 0x200,
+			EndPoint = 0x400,
+			StartPoint = 0x800,
+			Openings = 0x1000,
+			Middle = 0x2000,
+			nTile = 0x4000,
+			SegmentOrEdgePoints = 0x8000,
+			VertPoints = 0x10000,
+			Wall = 0x20000,
+			Sides = 0x40000,
+			PolygonPoint = 0x80000,
+			SpecialSnapOnGeometry = 0x100000
 		}
 
 		// protected fields, properties
@@ -1897,6 +1925,15 @@ namespace Torvolio.CyCore.Tools
 		/// </summary>
 		bool KeepSnapsOnObject(SnapInfo info)
 		{
+			// The tools' names of the hits they snap at, by kind (SpecialSnapOnGeometry: every kind).
+			const SnapOnObjectFlags vertex = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.RepresentantPoint | SnapOnObjectFlags.EndPoint
+				| SnapOnObjectFlags.StartPoint | SnapOnObjectFlags.VertPoints | SnapOnObjectFlags.PolygonPoint | SnapOnObjectFlags.SpecialSnapOnGeometry;
+			const SnapOnObjectFlags edge = SnapOnObjectFlags.Edge | SnapOnObjectFlags.BoxRim | SnapOnObjectFlags.Measure | SnapOnObjectFlags.SnapPointOnPolys
+				| SnapOnObjectFlags.Middle | SnapOnObjectFlags.nTile | SnapOnObjectFlags.SegmentOrEdgePoints | SnapOnObjectFlags.Wall
+				| SnapOnObjectFlags.Sides | SnapOnObjectFlags.SpecialSnapOnGeometry;
+			const SnapOnObjectFlags face = SnapOnObjectFlags.Face | SnapOnObjectFlags.BoxInterior | SnapOnObjectFlags.SpecialSnapOnGeometry;
+			const SnapOnObjectFlags obj = SnapOnObjectFlags.Object | SnapOnObjectFlags.UprightObject | SnapOnObjectFlags.Openings
+				| SnapOnObjectFlags.SpecialSnapOnGeometry;
 			if (adjustAtObjectFlags == SnapOnObjectFlags.None)
 			{
 				return true;
@@ -1907,14 +1944,14 @@ namespace Torvolio.CyCore.Tools
 				{
 					case SnapData.SnapType.Point:
 					case SnapData.SnapType.Intersection:
-						return (adjustAtObjectFlags & SnapOnObjectFlags.Vertex) == 0;
+						return (adjustAtObjectFlags & vertex) == 0;
 					case SnapData.SnapType.Line:
 					case SnapData.SnapType.DynamicReferenceLine:
-						return (adjustAtObjectFlags & SnapOnObjectFlags.Edge) == 0;
+						return (adjustAtObjectFlags & edge) == 0;
 					case SnapData.SnapType.Plane:
-						return (adjustAtObjectFlags & SnapOnObjectFlags.Face) == 0;
+						return (adjustAtObjectFlags & face) == 0;
 					default:
-						return (adjustAtObjectFlags & SnapOnObjectFlags.Object) == 0;
+						return (adjustAtObjectFlags & obj) == 0;
 				}
 			});
 			return info.Count > 0;

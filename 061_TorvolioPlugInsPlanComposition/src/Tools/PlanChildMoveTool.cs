@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       }
 
       // allow snapping of foils:
-      this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
+      this.adjustAtObjectFlags = SnapOnObjectFlags.PolygonPoint;
     }
     #endregion
 

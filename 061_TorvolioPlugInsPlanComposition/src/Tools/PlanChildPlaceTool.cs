@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       base.ToggleOffsets.Add(wireP4);
 
       // allow snapping of foils:
-      this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
+      this.adjustAtObjectFlags = SnapOnObjectFlags.PolygonPoint;
     }
     #endregion
 

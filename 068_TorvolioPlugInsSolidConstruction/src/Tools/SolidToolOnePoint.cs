@@ -35,7 +35,7 @@ public class SolidToolOnePoint : ToolOnePoint {
         : base(doc, foil, SolidConstruction.GetString(primitiveType), null, ExclusiveMode.None) {
         restrictToWorkingPlane = false;
         // Snapping is limited to end points of existing objects.
-        adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
+        adjustAtObjectFlags = SnapOnObjectFlags.EndPoint;
 
         this.createSubtraction = createSubtraction;
         BasePropertiesCollList basePropsList;

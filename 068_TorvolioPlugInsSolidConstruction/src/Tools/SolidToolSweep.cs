@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
               Torvolio.CyCore.Tools.Tool.ExclusiveMode.NoExclusivity,
               closedPoly ? PolyType.Half : PolyType.Whole)
     {
-      this.adjustAtObjectFlags = Torvolio.CyCore.Tools.Tool.SnapOnObjectFlags.All;
+      this.adjustAtObjectFlags = Torvolio.CyCore.Tools.Tool.SnapOnObjectFlags.SpecialSnapOnGeometry;
       this.restrictToWorkingPlane = false;
 
       // Größentauchkörper entreißen oder ggf. erzeugen.

@@ -95,7 +95,7 @@ namespace FenviVan.MelvaTix.Tools
             }
             // Set after the base constructor so these values replace whatever the base class
             // assigned.
-            this.flags = Tool.ToolFlags.DoneByEnter;
+            this.flags = Tool.ToolFlags.AllowInDraw;
             this.restrictToWorkingPlane = false;
         }
 

@@ -30,7 +30,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         public ToolBeamSelect( Document doc, BFoil foil, string undoText, Cursor cursor, TypeList selTypeList )
             : base( doc, foil, undoText, cursor, selTypeList ) {
 
-            this.flags = Tool.ToolFlags.NoPointConstruction;
+            this.flags = Tool.ToolFlags.selectTool;
             // Only the default cursor gets the box flags; a cursor passed in is used unchanged.
             if( cursor == null ) {
                 CursorBeamSelect cur = new CursorBeamSelect( this );

@@ -32,7 +32,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         public ToolBeamSelectOverLine( Document doc, BFoil foil, string undoText, Cursor cursor )
             : base( doc, foil, undoText, cursor, null ) {
             try {
-                this.flags = Tool.ToolFlags.NoPointConstruction;
+                this.flags = Tool.ToolFlags.selectTool;
             if( cursor == null ) {
                     CursorBeamSelect cur = new CursorBeamSelect( this );
                     cur.cursorFlags = CursorBeamSelectFlags.boxed | CursorBeamSelectFlags.boxArrow | CursorBeamSelectFlags.line|CursorBeamSelectFlags.cross;

@@ -33,7 +33,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			: base(doc, foil, undoText, cursor, selTypeList)
 		{
 			// A cursor passed in is used as given; only the default cursor gets these flags.
-			this.flags = ToolFlags.NoPointConstruction;
+			this.flags = ToolFlags.Restricted;
 			if (cursor == null)
 			{
 				CursorBeamSelect pointcursor = new CursorBeamSelect(this);

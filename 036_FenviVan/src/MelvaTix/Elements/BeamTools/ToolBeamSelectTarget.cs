@@ -23,7 +23,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         public ToolBeamSelectTarget( Document doc, BFoil foil, string undoText, Cursor cursor, TypeList selTypeList )
             : base( doc, foil, undoText, cursor, selTypeList ) {
 
-            this.flags = Tool.ToolFlags.NoPointConstruction;
+            this.flags = Tool.ToolFlags.selectTool;
             // A cursor passed in by the caller is kept as is; only the default cursor gets the
             // plane flag.
             if( cursor == null ) {

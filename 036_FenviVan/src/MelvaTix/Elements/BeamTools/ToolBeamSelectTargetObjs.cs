@@ -38,7 +38,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 		public ToolBeamSelectTargetObjs(Document doc, BFoil foil, string undoText, Cursor cursor, TypeList selTypeList)
 			: base(doc, foil, undoText, cursor, selTypeList)
 		{
-			this.flags = ToolFlags.NoPointConstruction;
+			this.flags = ToolFlags.Restricted;
 			if (cursor == null)
 			{
 				CursorBeamSelect pointcursor = new CursorBeamSelect(this);

@@ -36,7 +36,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
 
         public ToolSelectPlane3P( Document doc, BFoil foil, string undoText, Cursor cursor )
             : base( doc, foil, undoText, cursor, null ) {
-            this.flags = Tool.ToolFlags.NoPointConstruction;
+            this.flags = Tool.ToolFlags.selectTool;
             (cursor as CursorBeamSelect).cursorFlags = CursorBeamSelectFlags.boxed | CursorBeamSelectFlags.boxArrow | CursorBeamSelectFlags.plane;
         }
 

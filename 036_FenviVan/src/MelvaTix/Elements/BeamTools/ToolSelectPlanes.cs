@@ -51,7 +51,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 		public ToolSelectPlanes(Torvolio.CyCore.Document doc, BFoil foil, string undoText, Torvolio.CyCore.Cursors.Cursor cursor)
 			: base(doc, foil, undoText, cursor, (TypeList)null)
 		{
-			flags = Tool.ToolFlags.DoneByEnter;
+			flags = Tool.ToolFlags.enableUndoRedo;
 		}
 
 		public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)

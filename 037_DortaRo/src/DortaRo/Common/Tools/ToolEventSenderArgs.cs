@@ -136,7 +136,7 @@ namespace DortaRo.Common.Tools
                this.selTypeList.Add(t);
             }
          }
-         flags = Tool.ToolFlags.NoPointConstruction;
+         flags = Tool.ToolFlags.autoRedraw;
          this.restrictToWorkingPlane = false;
       }
 
@@ -596,7 +596,7 @@ namespace DortaRo.Common.Tools
        public TorvolioToolSelectElements(Document doc, BFoil foil, Tool calledTool, String undoText, Cursor cursor, TypeList selTypeList)
        :base(doc,foil,undoText,calledTool,cursor,selTypeList)
        {
-          this.flags = ToolFlags.NoPointConstruction;
+          this.flags = ToolFlags.autoRedraw;
        }
 
        public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)

@@ -47,7 +47,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 	public TorvolioToolSelectPlanes(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor)
 		: base(doc, foil, undoText, calledTool, cursor, (TypeList)null)
 	{
-		flags = Tool.ToolFlags.NoPointConstruction;
+		flags = Tool.ToolFlags.ReceivesMouseMove;
 		if (cursor == null)
 		{
 			Cursor3dSelectBar cursor3dSelectBar = new Cursor3dSelectBar(this);

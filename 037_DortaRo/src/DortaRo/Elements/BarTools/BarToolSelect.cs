@@ -38,7 +38,7 @@ namespace DortaRo.Elements.BarTools {
 		public BarToolSelect(CyCore.Document doc,CyCore.BFoil foil,CyCore.Tools.Tool calledTool,string undoText,CyCore.Cursors.Cursor cursor, CyCore.Collections.TypeList selTypeList)
 			: base( doc, foil, undoText, calledTool, cursor, selTypeList ) {
 			// The tool is switched off for recurring use.
-			this.flags	= CyCore.Tools.Tool.ToolFlags.NoPointConstruction;
+			this.flags	= CyCore.Tools.Tool.ToolFlags.RecurringToolOff;
 
 			// With no cursor passed, a boxed bar-selection cursor is created so that picked bars
 			// can be highlighted.

@@ -223,7 +223,7 @@ namespace DortaRo.Common.Tools.Roof
     public ToolSelectRoofsInDifferentFoils(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
       : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._cntMaxRoofs = cntMaxFaces;
       this.CreateRoofSurfaceBufferForAllFoils(true);
       if (cursor == null)
@@ -284,7 +284,7 @@ namespace DortaRo.Common.Tools.Roof
     public ToolSelectRoofs(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
       : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._cntMaxRoofs = cntMaxFaces;
       this.CreateRoofSufaceBuffer(true);
       if (cursor == null)
@@ -345,7 +345,7 @@ namespace DortaRo.Common.Tools.Roof
     public ToolSelectRoofSurfaces(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
       : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._cntMaxFaces = cntMaxFaces;
       this.CreateRoofSufaceBuffer(true);
       if (cursor == null)
@@ -435,7 +435,7 @@ namespace DortaRo.Common.Tools.Roof
     public ToolRoofVerge(Document doc, BFoil foil, string undoText)
       : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._roofDraggProperties = (RoofDraggMainProperties) Application.BaseProps.FindBaseProperties(typeof (RoofDraggMainProperties), 0);
       if (this._roofDraggProperties == null)
       {
