@@ -440,7 +440,7 @@ namespace Torvolio.ZenlaFen
       p_butTool.SharedProps.Enabled = false;
 
       // Any other style keeps the manager's default display style.
-      if(tool.DisplayStyle == ToolsData.ToolStyle.ImageAndText)
+      if(tool.DisplayStyle == ToolsData.ToolStyle.IconAndText)
         p_butTool.SharedProps.DisplayStyle = ToolDisplayStyle.ImageAndText;
 
       this.toolbarsManager.Tools.Add(p_butTool);

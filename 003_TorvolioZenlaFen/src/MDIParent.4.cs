@@ -37,16 +37,16 @@ namespace Torvolio.ZenlaFen
       {
         switch (buttonState)
         {
-          case ToolButtonState.Disabled:
+          case ToolButtonState.ToolDisabled:
             toolbarsManager.Tools[key].SharedProps.Enabled = false; 
             break;
-          case ToolButtonState.Enabled :
+          case ToolButtonState.ToolEnabled :
             toolbarsManager.Tools[key].SharedProps.Enabled = true;
             break;
-          case ToolButtonState.Hidden:
+          case ToolButtonState.ToolHide:
             toolbarsManager.Tools[key].SharedProps.Visible = false;
             break;
-          case ToolButtonState.Visible:
+          case ToolButtonState.ToolShow:
             toolbarsManager.Tools[key].SharedProps.Visible = true;
             break;
         }

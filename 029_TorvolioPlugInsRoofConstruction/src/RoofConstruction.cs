@@ -319,7 +319,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolsData26.ToolType = ToolsData.TypeOfTool.ToggleButton;
 			toolsData26.ToolImageIndex = RoofConstruction.i_CladdingOnOff;
 			toolsData26.ToolTipText = toolsData26.ToolName;
-			toolsData26.DisplayStyle = ToolsData.ToolStyle.ImageOnly;
+			toolsData26.DisplayStyle = ToolsData.ToolStyle.TticImageOnly;
 			toolsData26.ToolClickHandler = new ToolClickEventHandler(RoofConstruction.ViewingToolOnOff);
 			toolbarToolsData.ToolbarTools.Add(toolsData26);
 			plugInHost.ToolbarAddTools(toolbarToolsData);

@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 			visuObject.Lines3D.Clear();
 			visuFaces.ClearGeometry();
 
-			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCursor3D))
+			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.Cursor))
 				return;
 
 			// Only the cross wire is drawn, without pick box and target.

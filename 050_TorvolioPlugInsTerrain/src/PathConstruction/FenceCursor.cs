@@ -335,7 +335,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             visuFaces.RemoveChildren();
 
             // Without the default drawing flags, the preview stays cleared.
-            if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCursor3D)) return;
+            if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.Default)) return;
 
             DrawCrosswire3D(point);
 

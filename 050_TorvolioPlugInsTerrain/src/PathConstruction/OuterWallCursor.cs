@@ -380,7 +380,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			visuFaces.ClearGeometry();
 			visuFaces.RemoveChildren();
 
-			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCrosswire3D))
+			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.Crosswire))
 				return;
 
 			this.DrawCrosswire3D(point, null);

@@ -32,12 +32,13 @@ namespace Torvolio.CyCore.Cursors
         #region Constants
 
         /// <summary>
-        /// These are the default drawing flags: cursor geometry, crosswire and filled faces.
+        /// These are the default drawing flags: cursor geometry, crosswire and filled faces (also under the parts' names).
         /// </summary>
         protected const CursorDrawingFlags drawingFlagsAll =
             CursorDrawingFlags.DrawCursor3D |
             CursorDrawingFlags.DrawCrosswire3D |
-            CursorDrawingFlags.FillFaces3D;
+            CursorDrawingFlags.FillFaces3D | CursorDrawingFlags.Cursor | CursorDrawingFlags.Crosswire | CursorDrawingFlags.CrosswireCursor |
+            CursorDrawingFlags.DrawCrosswireCursor | CursorDrawingFlags.Default | CursorDrawingFlags.LabelCenter;
 
         #endregion // Constants
 

@@ -8,6 +8,12 @@ namespace Torvolio.CyPlugIn
 		Enabled,
 		Disabled,
 		Hidden,
-		Visible
+		Visible,
+		// 003_TorvolioZenlaFen/src/MDIParent.4.cs (EditToolButtonState) switches on these names where its twin
+		// 075_TorvolioZenlaFen/src/MDIParent.5.cs tests Disabled, Enabled, Hidden and Visible, with the same actions.
+		ToolDisabled = Disabled,
+		ToolEnabled = Enabled,
+		ToolHide = Hidden,
+		ToolShow = Visible
 	}
 }

@@ -112,7 +112,12 @@ namespace Torvolio.CyCore.PlugIn
 			None,
 			ImageOnly,
 			ImageAndText,
-			CheckButton
+			CheckButton,
+			// named by the roof construction plug-in
+			TticImageOnly,
+			// 002_BrivelinZenlaFen/src/MDIParent.5.cs shows a tool's text beside its image for IconAndText where its
+			// twin 003_TorvolioZenlaFen/src/MDIParent.4.cs does it for ImageAndText.
+			IconAndText = ImageAndText
 		}
 
 		private readonly Guid toolID;

@@ -12,7 +12,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (tool == null)
         throw new Torvolio.PrilaZo.BaseArgumentNullException ("tool");
 
-      this.drawFlags = Torvolio.CyCore.Cursors.CursorDrawingFlags.DrawCursor3D;
+      this.drawFlags = Torvolio.CyCore.Cursors.CursorDrawingFlags.LabelCenter;
       this.CreateDefaultCursor3D ();
     }
 

@@ -227,7 +227,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       visuObject.RemoveChildren();
       visuFaces.ClearGeometry();
       visuFaces.RemoveChildren();
-      if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCrosswire3D)) return;
+      if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCrosswireCursor)) return;
       DrawCrosswire3D(point);
       SolidToolFree sTool = tool as SolidToolFree;
       // The polygon outline uses the plane of the picked points when there are at least three,

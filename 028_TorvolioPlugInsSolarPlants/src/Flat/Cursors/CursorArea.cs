@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors
 			visuObject.Lines3D.Clear();
 			visuFaces.ClearGeometry();
 
-			if ( !FlagSet.AnyFlagsSet( drawFlags, CursorDrawingFlags.DrawCrosswire3D ) )
+			if ( !FlagSet.AnyFlagsSet( drawFlags, CursorDrawingFlags.CrosswireCursor ) )
 			{
 				return;
 			}

@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Cursors
 
 			// The old geometry is cleared before this check, so a cursor without the crosswire
 			// flag leaves nothing behind.
-			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.DrawCrosswire3D))
+			if (!FlagSet.AnyFlagsSet(drawFlags, CursorDrawingFlags.Crosswire))
 			{
 				return;
 			}

@@ -325,7 +325,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 			visuObject.Lines3D.Clear();
 			visuFaces.ClearGeometry();
 			// Only cursors created for 3D have the crosswire flag set.
-			if ( !FlagSet.AnyFlagsSet( drawFlags, CursorDrawingFlags.DrawCrosswire3D ) )
+			if ( !FlagSet.AnyFlagsSet( drawFlags, CursorDrawingFlags.CrosswireCursor ) )
 			{
 				return;
 			}
