@@ -213,7 +213,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
             if (wizard.ShowDialog(Application.MDIWindow, list) == DialogResult.OK)
             {
                 // FromBaseProps runs with this undo entry open.
-                Application.ActiveDocument.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, Strings.strWall);
+                Application.ActiveDocument.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Object, Strings.strWall);
 
                 // The target group is the one at CurrentIndex. Its walls take their layout from
                 // the first wall of the group at SourceIndex.
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             if (wizard.ShowDialog(Application.MDIWindow, list) == DialogResult.OK)
             {
-                doc.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, Strings.strWall);
+                doc.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Object, Strings.strWall);
 
                 // View managers are switched off during the loop, and the returned state is kept
                 // so it can be restored afterwards.

@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       doc.DisableAllViewMans(ViewManEnableToggleFlags.None);
       // A single undo entry covers every changed wall and every connected wall, so one undo
       // reverts the whole transfer. It must be closed before InitializeUpdate runs.
-      doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Resources.Strings.strWall);
+      doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, Resources.Strings.strWall);
 
       BaseObjectCollList connectedWalls = new BaseObjectCollList();
       // Each wall is handled on its own. If one throws, it is skipped and the rest still get the

@@ -902,7 +902,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				if (xmlroofImport.OpenAndCreate())
 				{
 					string strText = ResourceHelper.GetString("strXML_Import_SDS");
-					flag2 = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, strText);
+					flag2 = document.DocUndoManager.OpenEntry(UndoManager.UndoType.AddObject, strText);
 					List<BaseWall> wallList = xmlroofImport.WallList;
 					if (wallList != null && wallList.Count > 0)
 					{

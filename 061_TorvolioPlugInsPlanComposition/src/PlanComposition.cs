@@ -616,7 +616,7 @@ namespace Torvolio.PlugIns.PlanComposition
                             vmp.ActivePlanChild = null;
 
                         // delete plan child
-                        activeView.Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed,ResourceHelper.GetString("strUndoPlanChildDelete"));
+                        activeView.Document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Modify,ResourceHelper.GetString("strUndoPlanChildDelete"));
                         activeView.Document.Remove(planChild, Document.UndoMode.Record);
                         activeView.Document.DocUndoManager.CloseEntry();
                     }

@@ -252,7 +252,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			bool flag = settings.TargetDoc.DisableAllViewMans(ViewManEnableToggleFlags.None);
 			try
 			{
-				settings.TargetDoc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
+				settings.TargetDoc.DocUndoManager.OpenEntry(UndoManager.UndoType.eRegisterExecution, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
 				BEnvironment environment = AECManager.GetEnvironment(settings.TargetDoc);
 				// A new project reuses its existing current building; otherwise a fresh building
 				// is inserted and registered.

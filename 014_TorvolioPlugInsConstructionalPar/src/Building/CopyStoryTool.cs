@@ -368,7 +368,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             {
                 #region Check Target's Building, Level, and Foils
 
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed,ResourceHelper.GetString("strBuildingSingular"));
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.WriteAccessOpened,ResourceHelper.GetString("strBuildingSingular"));
                 StoryProperties clonedProperties = new StoryProperties();
 
                 clonedProperties.CopyValuesFrom(story.Props);

@@ -289,7 +289,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             {
                 // Everything from here to CloseEntry forms one grouped undo entry, so inserting
                 // the window, its sill text and its wall link is undone as a single step.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.GroupObjects,undoText);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.grouping,undoText);
 
                 // zwischenzeitlich Parent auf null setzen
                 // (wegen Transformation sonst Verschiebung der gesamten Wand)

@@ -68,7 +68,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 							{
 								// The undo snapshot of both walls is taken before anything is
 								// changed, so undo restores the state from before the disconnect.
-								document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, ResourceHelper.GetString("strFixedIntersectionRemoved"), null, false);
+								document.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, ResourceHelper.GetString("strFixedIntersectionRemoved"), null, false);
 								if (connectedWall != null)
 									document.DocUndoManager.AddElement(connectedWall);
 								document.DocUndoManager.AddElement(CurrentWall);
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				bool enableViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.Undoable);
 				try
 				{
-					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, ResourceHelper.GetString("strFixedIntersectionInserted"), null, false);
+					document.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, ResourceHelper.GetString("strFixedIntersectionInserted"), null, false);
 					document.DocUndoManager.AddElement(wall1);
 					document.DocUndoManager.AddElement(wall2);
 					document.DocUndoManager.CloseEntry();

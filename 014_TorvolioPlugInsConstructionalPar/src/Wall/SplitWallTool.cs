@@ -61,13 +61,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     children.Add((IAECElement)((ICloneable)child).Clone());
                 #region Delete current wall
                 // Removal is an enclosed entry, and the insertions form a standard entry.
-                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, ResourceHelper.GetString("strSplitWallUndo01"), null, false);
+                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Enclosed, ResourceHelper.GetString("strSplitWallUndo01"), null, false);
                 CurrentWall.TransparentVisualization = false;
                 document.Remove(CurrentWall, CyCore.Document.UndoMode.Undo);
                 document.DocUndoManager.CloseEntry();
                 #endregion
                 #region Create new walls
-                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Changed, ResourceHelper.GetString("strSplitWallUndo02"), null, false);
+                document.DocUndoManager.OpenEntry(CyCore.UndoRedo.UndoManager.UndoType.Standard, ResourceHelper.GetString("strSplitWallUndo02"), null, false);
                 //First wall
                 BaseWall newWall = (BaseWall)CurrentWall.Clone();
                 newWall.CenterLine.p2.CopyValuesFrom(perPoint);

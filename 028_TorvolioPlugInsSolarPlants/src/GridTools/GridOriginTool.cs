@@ -115,7 +115,7 @@ namespace GridTools
             {
                 running = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
 
-                document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed,
+                document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.GeometryModification,
                                                     referenceArea, undoText);
 
                 referenceArea.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);

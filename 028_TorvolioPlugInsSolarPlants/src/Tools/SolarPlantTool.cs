@@ -592,7 +592,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 
         InsertionRoofCrease.ParentRoofElement.AddChildElement(newPlant, false);
         // Inserting the plant is recorded as one undo entry.
-        document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, undoText);
+        document.DocUndoManager.OpenEntry(UndoManager.UndoType.NormalUndo, undoText);
         document.Insert(newPlant, InsertionRoofCrease.ParentRoofElement.Foil, undoText);
         document.DocUndoManager.CloseEntry();
 

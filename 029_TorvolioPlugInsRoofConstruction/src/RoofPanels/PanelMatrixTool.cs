@@ -420,7 +420,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 }
 
                 // All panels from one click form a single undo step.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, undoText);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.None, undoText);
                 document.Insert(objects, InsertionRoofCrease.ParentRoofElement.Foil, Document.UndoMode.AddToParent);
                 document.DocUndoManager.CloseEntry();
 

@@ -215,7 +215,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         public override void Rotate(Vector3 center, Vector3 axis, double angle, bool createUndoEntry)
         {
             if (createUndoEntry)
-                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transformed,
+                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transform,
                                                          this,
                                                          ResourceHelper.GetString("DPUValueSectionEdit.UValueSectionHandle.Caption"));
 
@@ -236,7 +236,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         {
             //undo alle entries
             if (createUndoEntry)
-                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transformed,
+                this.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Transform,
                                                          this,
                                                          ResourceHelper.GetString("DPUValueSectionEdit.UValueSectionHandle.Caption"));
 

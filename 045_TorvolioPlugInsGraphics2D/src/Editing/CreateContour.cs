@@ -640,7 +640,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				// Delete the source objects in an undo entry.
 				string createCompleteUndoText = string.Format ("{0} ({1} 1//2)", toolText, stepText);
 				// Step one records the removal of every chained object in one undoable entry.
-				document.DocUndoManager.OpenEntry (UndoManager.UndoType.Deleted, createCompleteUndoText, null, false);
+				document.DocUndoManager.OpenEntry (UndoManager.UndoType.UndoRedo, createCompleteUndoText, null, false);
 				foreach (IBaseObject iObj in collSegments)
 				{
 					BaseObject bObj=iObj as BaseObject;

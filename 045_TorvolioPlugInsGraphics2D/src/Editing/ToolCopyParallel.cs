@@ -241,7 +241,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
       try
       {
-        document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, ResourceHelper.GetString("strToolCopyParallel"));
+        document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectCreation, ResourceHelper.GetString("strToolCopyParallel"));
 
         BaseLine line = sourceObject as BaseLine;
         if (line != null)

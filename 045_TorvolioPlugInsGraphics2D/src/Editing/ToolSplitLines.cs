@@ -418,7 +418,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					if(resultingList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
 
 						for(int i = 1; i < resultingList.Count; i++)
 						{
@@ -458,7 +458,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					if(polyList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
 
 						for(int i = 1; i < polyList.Count; i++)
 						{

@@ -498,7 +498,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           Line2 lineToClip = new Line2(new Vector2(clipViewMan.WCtoViewManC(line.StartPoint)),
                                        new Vector2(clipViewMan.WCtoViewManC(line.EndPoint)));
 
-          document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed,
+          document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectRedim,
             ResourceHelper.GetString("strToolTrimLinesUndo"));
 
           document.DocUndoManager.AddElement(line);
@@ -611,7 +611,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
           string undoText = newPolysWhileTrimming.Count > 1 ?
             string.Format("{0} ({1} 1//2)", str1, str2) : str1;
 
-          document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
+          document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectRedim, undoText);
 
           document.DocUndoManager.AddElement(poly);
           document.ViewManRemove(poly, false);
@@ -622,7 +622,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
           if (newPolysWhileTrimming.Count > 1)
           {
-            document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted,
+            document.DocUndoManager.OpenEntry(UndoManager.UndoType.ObjectCreation,
               string.Format("{0} ({1} 2//2)", str1, str2));
             for (int i = 1; i < newPolysWhileTrimming.Count; i++)
             {

@@ -83,7 +83,48 @@ namespace Torvolio.CyCore.UndoRedo
 			/// <summary>
 			/// This marks an undo event as resize
 			/// </summary>
-			Resized
+			Resized,
+			// named by the callers that open undo entries, each its own (an entry is replayed as the kind KindOf gives)
+			Add, Additive, AddObject, CreateNewObjects, Delete, DeleteAElement, DeleteBObject, Deletion, Edit,
+			Element, Enclosed, eRegisterExecution, eRestoreElement, eTransformed, GeometryModification, grouping,
+			Insert, InsertAElement, Insertion, Modification, Modified, Modify, ModifyObject, Move, None, none,
+			NormalUndo, normalUndoEntry, Object, ObjectCreation, ObjectRedim, PropertyChange, Remove, Replay, Reshape,
+			SingleCommand, Standard, Transform, treeList, TreeMutation, UndoRedo, Update, User, UserData,
+			UTUpdateObjects, WriteAccessOpened
+		}
+
+		/// <summary>
+		/// The kind an entry opened under a caller's name is replayed as: the objects that the callers add
+		/// to it are inserted, deleted, changed, moved, transformed or grouped ones.
+		/// </summary>
+		public static UndoType KindOf(UndoType type)
+		{
+			switch (type)
+			{
+				case UndoType.Add: case UndoType.AddObject: case UndoType.CreateNewObjects: case UndoType.Insert:
+				case UndoType.InsertAElement: case UndoType.Insertion: case UndoType.None: case UndoType.none:
+				case UndoType.NormalUndo: case UndoType.ObjectCreation: case UndoType.Replay: case UndoType.treeList:
+				case UndoType.User:
+					return UndoType.Inserted;
+				case UndoType.Delete: case UndoType.DeleteAElement: case UndoType.DeleteBObject: case UndoType.Deletion:
+				case UndoType.eRestoreElement: case UndoType.Remove: case UndoType.UndoRedo:
+					return UndoType.Deleted;
+				case UndoType.Additive: case UndoType.Edit: case UndoType.Element: case UndoType.Enclosed:
+				case UndoType.eRegisterExecution: case UndoType.GeometryModification: case UndoType.Modification:
+				case UndoType.Modified: case UndoType.Modify: case UndoType.ModifyObject: case UndoType.normalUndoEntry:
+				case UndoType.Object: case UndoType.ObjectRedim: case UndoType.PropertyChange: case UndoType.Reshape:
+				case UndoType.SingleCommand: case UndoType.Standard: case UndoType.TreeMutation: case UndoType.Update:
+				case UndoType.UserData: case UndoType.UTUpdateObjects: case UndoType.WriteAccessOpened:
+					return UndoType.Changed;
+				case UndoType.grouping:
+					return UndoType.GroupObjects;
+				case UndoType.Move:
+					return UndoType.Moved;
+				case UndoType.eTransformed: case UndoType.Transform:
+					return UndoType.Transformed;
+				default:
+					return type;
+			}
 		}
 		
 		#region Members
@@ -244,6 +285,7 @@ namespace Torvolio.CyCore.UndoRedo
 		/// <returns>TRUE, if successful, FALSE otherwise</returns>
 		public bool OpenEntry(UndoType type, string desc, object data, bool addUndoTypeText)
 		{
+			type = KindOf(type);
 			// First clean possible old entry
             if (currentEntry != null)
             {

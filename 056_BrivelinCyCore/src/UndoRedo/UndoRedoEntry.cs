@@ -44,7 +44,7 @@ namespace Torvolio.CyCore.UndoRedo
         public UndoRedoEntry(UndoManager m, UndoManager.UndoType type, string desc, object data)
 		{
             this.undoMan = m;
-            this.theType = type;
+            this.theType = UndoManager.KindOf(type);
             this.desc = desc;
             this.data = data;
             this.ObjsStack = new Stack();

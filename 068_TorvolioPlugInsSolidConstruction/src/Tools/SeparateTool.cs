@@ -171,7 +171,7 @@ public class SeparateTool : ToolChooseObject {
             doc.Remove(subject, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
 
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", separateUndoText, separateStep));
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2//2)", separateUndoText, separateStep));
             doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
         } finally {
@@ -244,7 +244,7 @@ public class SeparateTool : ToolChooseObject {
             doc.Remove(subject, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
 
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", dissolveUndoText, dissolveStep));
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Replay, string.Format("{0} ({1} 2//2)", dissolveUndoText, dissolveStep));
             doc.Insert(separatedObjects, foil, Document.UndoMode.UndoAndRedo);
             doc.DocUndoManager.CloseEntry();
         } finally {

@@ -85,14 +85,14 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
           string.Format ("{0} ({1} 1//2)", zzBezeichnungUndo, zzToolStep);
         // Removal and insertion are two separate undo entries, labelled step 1/2 and step 2/2 with
         // the tool's undo text.
-        doc.DocUndoManager.OpenEntry (Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, zzArbeitsschrittUndo);
+        doc.DocUndoManager.OpenEntry (Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Remove, zzArbeitsschrittUndo);
 
         doc.Remove (grundKoerper, Torvolio.CyCore.Document.UndoMode.UseParentUndoEntry);
 
         doc.DocUndoManager.CloseEntry ();
 
         doc.DocUndoManager.OpenEntry (
-          Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted,
+          Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert,
           string.Format ("{0} ({1} 2//2)", zzBezeichnungUndo, zzToolStep));
 
         // The new body goes on the original body's foil.

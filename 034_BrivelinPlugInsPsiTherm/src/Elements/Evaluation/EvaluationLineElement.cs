@@ -219,7 +219,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		public override void Rotate(Vector3 center, Vector3 axis, double angle, bool createUndoEntry)
 		{
 			if (createUndoEntry)
-				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Changed, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
+				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Element, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
 
 			// The element is taken out of the views before its points change and inserted again
 			// afterwards, so the views rebuild its drawing.
@@ -235,7 +235,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 		public override void Mirror(Vector3 center, Vector3 axis, bool createUndoEntry)
 		{
 			if (createUndoEntry)
-				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Changed, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
+				this.Document.DocUndoManager.AddOneEntry (UndoManager.UndoType.Element, this, ResourceHelper.GetString ("strEvaluationLineSingular"));
 
 			Matrix4 mir = new Matrix4 ();
 			mir.InitMirrored (center, axis);

@@ -101,7 +101,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 cursMod.Angle = 0.0;
 
                 // Insertion and the detail reference are grouped in one additive undo entry.
-                bool newEntry = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
+                bool newEntry = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Additive, undoText);
 
                 if (startViewMap.ViewMan is ViewManTopView)
                     document.Insert(obj, foil, Document.UndoMode.dontUndo);

@@ -81,7 +81,7 @@ namespace Torvolio.DalbeNia
                     // An undo entry is opened only when none is current, so this rename joins an
                     // edit already in progress instead of starting a second entry.
                     if (doc1.DocUndoManager.CurrentEntry == null)
-                        doc1.DocUndoManager.AddOneEntry(UndoManager.UndoType.Changed, view_foil);
+                        doc1.DocUndoManager.AddOneEntry(UndoManager.UndoType.Edit, view_foil);
 
                     // Get the new view names
                     string newViewName;
@@ -138,7 +138,7 @@ namespace Torvolio.DalbeNia
                 {
                     // Same rule as for views: the rename joins an open undo entry if one exists.
                     if (foil.Document.DocUndoManager.CurrentEntry == null)
-                        foil.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Changed, foil);
+                        foil.Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Edit, foil);
 
                     foil.Name = e.TreeNode.Text;
                 }

@@ -316,7 +316,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                         {
                             beamRafter = new BeamRafter(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
                             beamRafter.ConstructSolidGeometry();
-                            beamRafter.AddUndoEntry(Document.UndoMode.ModifyDocument, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
+                            beamRafter.AddUndoEntry(Document.UndoMode.ModifyDocument, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert);
                             beamRafter.InsertTreeToDocument(TreeArgs.defaultTreeArgs, base.foil, true);
                         }
                         else
@@ -324,7 +324,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             BeamRafter beamRafter2 = baseRoofCrease.CreateRafter(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
                             // The crease is recorded in the undo entry before it is removed, so
                             // undo restores it as it was before the rafter was added.
-                            TreeUndoEntry treeUndoEntry = new TreeUndoEntry(base.document, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, this.undoText);
+                            TreeUndoEntry treeUndoEntry = new TreeUndoEntry(base.document, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Delete, this.undoText);
                             treeUndoEntry.AddUndoElement(baseRoofCrease);
                             treeUndoEntry.CloseEntry();
                             // The crease leaves the document while its rafters, joints and

@@ -493,7 +493,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                             tmpArea.AddChildElement(classRafter, false);
                         }
 
-                        tmpArea.AddUndoEntry(Document.UndoMode.escape, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted);
+                        tmpArea.AddUndoEntry(Document.UndoMode.escape, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.none);
                         tmpArea.InsertTreeToDocument(TreeArgs.defaultTreeArgs, this.foil, true);
                     }
                     else
@@ -502,7 +502,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                         bool isCarpentry = RoofUtils.TestExistCarpentryPlugin(parentRoofShape);
 
                         TreeUndoEntry treeUndoEntry = new TreeUndoEntry(this.document,
-                            Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, this.undoText);
+                            Torvolio.CyCore.UndoRedo.UndoManager.UndoType.treeList, this.undoText);
 
                         // Undo has to cover the same element that is removed and inserted again
                         // below, or undo would restore only part of the tree.

@@ -125,7 +125,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                             String strSeperate1 = ResourceHelper.GetString("strSeperate") + " 1";
                             // The removal undo has to record the original elements before their
                             // trees are taken out of the document.
-                            TreeUndoEntry oldTreeUndo = new TreeUndoEntry(doc, UndoManager.UndoType.Deleted, strSeperate1);
+                            TreeUndoEntry oldTreeUndo = new TreeUndoEntry(doc, UndoManager.UndoType.DeleteAElement, strSeperate1);
 
                             foreach (SeperateInfo seperateInfo in arrangeList)
                             {
@@ -148,7 +148,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
                             //add new Beams and CHILDREN/ create NEW/CHILD UNDO
                             String strSeperate2 = ResourceHelper.GetString("strSeperate") + " 2";
-                            TreeUndoEntry newNcItemUndoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.Inserted, strSeperate2);
+                            TreeUndoEntry newNcItemUndoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.InsertAElement, strSeperate2);
 
                             foreach (SeperateInfo seperateInfo in arrangeList)
                             {

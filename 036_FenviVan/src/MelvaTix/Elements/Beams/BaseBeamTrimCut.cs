@@ -109,7 +109,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
           if(bufferProps.ObjectsBuffer.Count > 0)
           {
             // Undo
-            TreeUndoEntry undoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.Changed, ResourceHelper.GetString("strTrimCut"));
+            TreeUndoEntry undoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.Modification, ResourceHelper.GetString("strTrimCut"));
             // The undo entry must be closed before the beams change, so it holds their state from
             // before the cut.
             undoEntry.AddUndoElementList(bufferProps.Objects);
@@ -162,7 +162,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
           if(bufferProps.ObjectsBuffer.Count > 0)
           {
             // Undo
-            TreeUndoEntry undoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.Changed, ResourceHelper.GetString("strTrimCut"));
+            TreeUndoEntry undoEntry = new TreeUndoEntry(doc, UndoManager.UndoType.Modification, ResourceHelper.GetString("strTrimCut"));
             undoEntry.AddUndoElementList(bufferProps.Objects);
             undoEntry.CloseEntry();
 

@@ -642,7 +642,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                         baseRoofShape = baseRoofCrease.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
                         // The whole roof shape is recorded for undo before its tree is removed and
                         // rebuilt with the new board.
-                        TreeUndoEntry treeUndoEntry = new TreeUndoEntry(document, UndoManager.UndoType.Transformed, undoTextRef);
+                        TreeUndoEntry treeUndoEntry = new TreeUndoEntry(document, UndoManager.UndoType.eTransformed, undoTextRef);
                         treeUndoEntry.AddUndoElement(baseRoofShape);
                         treeUndoEntry.CloseEntry();
                         disableAllViewMans = BatiUtils.GetDisableAllViewMans(document);

@@ -73,7 +73,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 if (objectDocument != null && objectDocument.DocUndoManager != null)
                 {
                     var text = GetTypeName(TypeNameCase.Singular);
-                    objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, text);
+                    objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Update, text);
                     objectDocument.DocUndoManager.AddElement(undoRoofShape);
                     return;
                 }
@@ -697,7 +697,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 }
                 // The whole roof is recorded for undo before any change, because inserting the
                 // dormer cuts the roof surfaces.
-                var treeUndoEntry = new TreeUndoEntry(Document, UndoManager.UndoType.Changed, ResourceHelper.GetString("strInsertDormer"));
+                var treeUndoEntry = new TreeUndoEntry(Document, UndoManager.UndoType.Update, ResourceHelper.GetString("strInsertDormer"));
                 treeUndoEntry.AddUndoElement(baseRoofShape);
                 treeUndoEntry.CloseEntry();
                 ParentSection = baseSection;

@@ -109,7 +109,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
          if ((object)owner != null) {
             if ((object)this.objectDocument != null && (object)this.objectDocument.DocUndoManager != null) {
                string name = ResourceHelper.GetString("mnuSelectChangeRoofDragging");
-               this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, name);
+               this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Update, name);
                this.objectDocument.DocUndoManager.AddElement(owner);
             }
          }

@@ -2424,7 +2424,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             try
             {
                 // The undo entry is recorded before the tree leaves the document.
-                Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.Deleted, this, undoText);
+                Document.DocUndoManager.AddOneEntry(UndoManager.UndoType.eRestoreElement, this, undoText);
                 RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);
 
                 AddChildElement(window, false);

@@ -155,7 +155,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             {
                 string strUndo = ResourceHelper.GetString("strChangeRoofDragg");
 
-                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, strUndo);
+                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.UTUpdateObjects, strUndo);
                 objectDocument.DocUndoManager.AddElement(rs);
                 return;
             }
@@ -477,7 +477,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
                         // The whole roof shape is recorded as one undo entry before any of the
                         // creases change.
-                        doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, strUndo);
+                        doc.DocUndoManager.OpenEntry(UndoManager.UndoType.UTUpdateObjects, strUndo);
                         doc.DocUndoManager.AddElement(roofShape);
                         doc.DocUndoManager.CloseEntry();
 

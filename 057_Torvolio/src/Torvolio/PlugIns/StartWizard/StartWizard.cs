@@ -687,7 +687,7 @@ namespace Torvolio.PlugIns.StartWizard
             {
                 Document doc = Application.ActiveDocument;
 
-                doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted,
+                doc.DocUndoManager.OpenEntry(UndoManager.UndoType.User,
                     ResourceHelper.GetString("strUndoInsertPlan"));
 
                 // The returned flag records whether view managers were enabled, so they are only

@@ -1275,7 +1275,7 @@ namespace Torvolio.CaltaRa.Elements
         // that's why the delegate methods 'delegateAddUndoEntry' has to set, too
         if (this.treeMutationdDelegates.delegateAddUndoEntry != null)
         {
-          this.Tree.AddUndoEntry(Document.UndoMode.KeepUndo, UndoManager.UndoType.Changed);
+          this.Tree.AddUndoEntry(Document.UndoMode.KeepUndo, UndoManager.UndoType.TreeMutation);
           return;
         }
       }
@@ -2224,7 +2224,7 @@ namespace Torvolio.CaltaRa.Elements
       {
         // The undo entry is recorded before any change, so undo can restore the state before
         // removal.
-        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Deleted);
+        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Deletion);
 
         AECElement treeParent = null;
         AECElement rootElement = null;
@@ -2332,7 +2332,7 @@ namespace Torvolio.CaltaRa.Elements
 
       try
       {
-        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Inserted);
+        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Insertion);
 
         // The foil is captured before removal, because RemoveTreeFromDocument clears the element's
         // Foil.
@@ -2380,7 +2380,7 @@ namespace Torvolio.CaltaRa.Elements
         // The delegates are reset to the Changed reason before the undo entry and rebuild use
         // them.
         treeElement.InitDelegates(TreeMutationReason.Changed);
-        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.Changed);
+        treeElement.Tree.AddUndoEntry(undoMode, UndoManager.UndoType.TreeMutation);
 
         BFoil insertFoil = treeElement.Foil;
         if (insertFoil == null)

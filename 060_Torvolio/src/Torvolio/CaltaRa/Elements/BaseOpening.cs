@@ -538,14 +538,14 @@ namespace Torvolio.CaltaRa.Elements
 									targetPosition = newLine2.CreateCollinearPoint(newLine2.Length - OpeningWidth/2d);
 								}
 
-								UndoRedoEntry reshapeEntry = new UndoRedoEntry(Document.DocUndoManager, UndoManager.UndoType.Changed,
+								UndoRedoEntry reshapeEntry = new UndoRedoEntry(Document.DocUndoManager, UndoManager.UndoType.Reshape,
 								                                               Document.DocUndoManager.CurrentEntry.Description,
 								                                               Document.DocUndoManager.CurrentEntry.Data);
 								Vector3 moveBy = new Vector3(targetPosition - position);
-								Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Moved, GetTypeName(TypeNameCase.Singular), moveBy);
+								Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Move, GetTypeName(TypeNameCase.Singular), moveBy);
 								Move(moveBy, true);
 								Document.DocUndoManager.CloseEntry();
-								Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, reshapeEntry.Description, reshapeEntry.Data);
+								Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Reshape, reshapeEntry.Description, reshapeEntry.Data);
 								Document.DocUndoManager.AddElement((BaseObject) Parent);
 								Document.DocUndoManager.CloseEntry();
 								reshapeUndoInfo = new ReshapeMoveInfo(-moveBy, false);
@@ -568,14 +568,14 @@ namespace Torvolio.CaltaRa.Elements
 				{
 					if (Foil != null)
 					{
-						UndoRedoEntry reshapeEntry = new UndoRedoEntry(Document.DocUndoManager, UndoManager.UndoType.Changed,
+						UndoRedoEntry reshapeEntry = new UndoRedoEntry(Document.DocUndoManager, UndoManager.UndoType.Reshape,
 						                                               Document.DocUndoManager.CurrentEntry.Description,
 						                                               Document.DocUndoManager.CurrentEntry.Data);
-						Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Deleted, GetTypeName(TypeNameCase.Singular));
+						Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Delete, GetTypeName(TypeNameCase.Singular));
 						Document.DocUndoManager.AddElement(this);
 						Document.Remove(this, Torvolio.CyCore.Document.UndoMode.None, false, true);
 						Document.DocUndoManager.CloseEntry();
-						Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, reshapeEntry.Description, reshapeEntry.Data);
+						Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Reshape, reshapeEntry.Description, reshapeEntry.Data);
 						Document.DocUndoManager.AddElement((BaseObject) Parent);
 						Document.DocUndoManager.CloseEntry();
 					}

@@ -219,7 +219,7 @@ namespace Torvolio.CaltaRa.Elements
 				// change here can rebuild the whole roof tree.
 				AECElement root = GetRoot();
 
-				this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.Singular));
+				this.objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Modified, GetTypeName(TypeNameCase.Singular));
 				this.objectDocument.DocUndoManager.AddElement(root);
 			}
 		}

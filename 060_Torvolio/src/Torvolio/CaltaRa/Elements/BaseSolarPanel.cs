@@ -293,7 +293,7 @@ namespace Torvolio.CaltaRa.Elements
                 AECElement root = GetRoot();
 
                 // open the undo entry and add the element. Undo manager relies only on the root eh element.
-                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.Singular));
+                objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.ModifyObject, GetTypeName(TypeNameCase.Singular));
                 objectDocument.DocUndoManager.AddElement(root);
             }
         }

@@ -415,7 +415,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (objectDocument != null && objectDocument.DocUndoManager != null)
 			{
 				AECElement root = GetRoot();
-				objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, GetTypeName(TypeNameCase.CaseSensitiveSingular));
+				objectDocument.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, GetTypeName(TypeNameCase.CaseSensitiveSingular));
 				objectDocument.DocUndoManager.AddElement(root);
 			}
 		}

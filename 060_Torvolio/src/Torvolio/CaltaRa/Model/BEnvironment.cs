@@ -292,7 +292,7 @@ namespace Torvolio.CaltaRa.Model
 			//an undo entry with more children can be opened here
 			if (Document.CreatesItem(undoMode))
 				this.Document.DocUndoManager.OpenEntry(
-				  CyCore.UndoRedo.UndoManager.UndoType.Deleted,
+				  CyCore.UndoRedo.UndoManager.UndoType.DeleteBObject,
 				  ResourceHelper.GetString("strBuildingSingular"));
 
 			//remove the building from this list

@@ -247,7 +247,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
                     // All four chains are inserted under a single undo entry, so one undo removes
                     // them together.
-                    document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, Strings.strMultiMeasure);
+                    document.DocUndoManager.OpenEntry(UndoManager.UndoType.CreateNewObjects, Strings.strMultiMeasure);
                     // The bool passed with each chain is true for left and top and false for right
                     // and bottom.
                     BMeasureMultiAEC instance1 = new BMeasureMultiAEC(document, templateList, mQuote1, true);

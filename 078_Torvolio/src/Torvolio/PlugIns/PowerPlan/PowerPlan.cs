@@ -312,7 +312,7 @@ namespace Torvolio.PlugIns.PowerPlan
 		{
 			// One undo entry covers every symbol changed in this call. It is closed after the
 			// loop.
-			source.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Resources.strPowerSymbolSingular);
+			source.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.UserData, Resources.strPowerSymbolSingular);
 			PowerSymbolProperties srcProps = source.PowerProps;
 			BRoom room = null;
 			// If several referenced objects are rooms, the last one found is used.
@@ -653,7 +653,7 @@ namespace Torvolio.PlugIns.PowerPlan
 									room.Story.AddFoil(foil);
 								}
 
-								view.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, Resources.strInsertPowerSymbols);
+								view.Document.DocUndoManager.OpenEntry(UndoManager.UndoType.Insert, Resources.strInsertPowerSymbols);
 
 								// The foil is made active before the visual objects are built, and
 								// those objects are created against this foil.

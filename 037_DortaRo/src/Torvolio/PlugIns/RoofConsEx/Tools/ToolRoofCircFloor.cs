@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
             }
           }
           // The undo entry is added before the roof tree is inserted.
-          roof.AddUndoEntry(Document.UndoMode.addUndoRedoEntry, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed);
+          roof.AddUndoEntry(Document.UndoMode.addUndoRedoEntry, Torvolio.CyCore.UndoRedo.UndoManager.UndoType.normalUndoEntry);
           roof.InsertTreeToDocument(TreeArgs.defaultTreeArgs, foil, true);
         }
 

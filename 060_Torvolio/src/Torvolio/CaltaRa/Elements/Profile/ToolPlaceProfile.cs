@@ -80,7 +80,7 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 			}
 			// The insert is wrapped in one undo entry, so a single undo removes the placed
 			// outline.
-			document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);
+			document.DocUndoManager.OpenEntry(UndoManager.UndoType.SingleCommand, undoText);
 			if (currentViewMap.ViewMan.PrefersViewSpecific)
 			{
 				document.InsertExclusively(obj, currentViewMap, Document.UndoMode.CreateItem);

@@ -652,7 +652,7 @@ namespace Torvolio.CaltaRa.Elements.Wall.FacadeGrid
             bool flag = doc.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
             // The insert and its child inserts are recorded in one undo entry, so a single undo
             // removes the whole facade grid.
-            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed,
+            doc.DocUndoManager.OpenEntry(UndoManager.UndoType.PropertyChange,
                 ResourceHelper.GetString("strInsertFacade"));
 
             doc.Insert(facadeElem, facadeWall.Foil);
