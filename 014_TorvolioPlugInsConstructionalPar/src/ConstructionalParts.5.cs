@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       {
         FoundationToolStripes tool = new FoundationToolStripes(view.Document, view.ActiveFoil, Resources.Strings.strFoundationToolName,
                                                                null, WallTool.CursorType.TwoPoints,
-                                                               Tool.ExclusiveMode.Exclusive, false, false);
+                                                               Tool.ExclusiveMode.Foundation, false, false);
         view.Document.ToolStack.Push(tool, true);
       }
     }
@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       if (view != null && view.IsGraphicView && view.Document != null)
       {
         FoundationToolStripes tool = new FoundationToolStripes(view.Document, view.ActiveFoil, Resources.Strings.strFoundationToolName,
-                                                               null, WallTool.CursorType.TwoPointsSequenced, Tool.ExclusiveMode.Exclusive,
+                                                               null, WallTool.CursorType.TwoPointsSequenced, Tool.ExclusiveMode.Foundation,
                                                                false,
                                                                false);
         view.Document.ToolStack.Push(tool, true);
@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
       doc.DisableAllViewMans(ViewManEnableToggleFlags.None);
       // A single undo entry covers every changed wall and every connected wall, so one undo
       // reverts the whole transfer. It must be closed before InitializeUpdate runs.
-      doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Resources.Strings.strWall);
+      doc.DocUndoManager.OpenEntry(UndoManager.UndoType.Modify, Resources.Strings.strWall);
 
       BaseObjectCollList connectedWalls = new BaseObjectCollList();
       // Each wall is handled on its own. If one throws, it is skipped and the rest still get the

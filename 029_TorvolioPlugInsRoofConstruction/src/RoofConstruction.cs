@@ -319,7 +319,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			toolsData26.ToolType = ToolsData.TypeOfTool.ToggleButton;
 			toolsData26.ToolImageIndex = RoofConstruction.i_CladdingOnOff;
 			toolsData26.ToolTipText = toolsData26.ToolName;
-			toolsData26.DisplayStyle = ToolsData.ToolStyle.ImageOnly;
+			toolsData26.DisplayStyle = ToolsData.ToolStyle.TticImageOnly;
 			toolsData26.ToolClickHandler = new ToolClickEventHandler(RoofConstruction.ViewingToolOnOff);
 			toolbarToolsData.ToolbarTools.Add(toolsData26);
 			plugInHost.ToolbarAddTools(toolbarToolsData);
@@ -427,7 +427,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			if (view != null && view.IsGraphicView && view.Document != null)
 			{
-				RoofToolRect roofToolRect = new RoofToolRect(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nestable);
+				RoofToolRect roofToolRect = new RoofToolRect(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nonexclusive);
 				view.Document.ToolStack.Push(roofToolRect, true);
 			}
 		}
@@ -436,7 +436,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			if (view != null && view.IsGraphicView && view.Document != null)
 			{
-				RoofToolPoly roofToolPoly = new RoofToolPoly(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nestable);
+				RoofToolPoly roofToolPoly = new RoofToolPoly(view.Document, view.ActiveFoil, ResourceHelper.GetString("strRoofUndoText"), null, Tool.ExclusiveMode.Nonexclusive);
 				view.Document.ToolStack.Push(roofToolPoly, true);
 			}
 		}
@@ -458,7 +458,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// The how-tool receives the ID of the dormer shape tool it sits under, which
 				// selects the dormer type.
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeOnePoint toolDormerShapeOnePoint = new ToolDormerShapeOnePoint(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow1"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
+				ToolDormerShapeOnePoint toolDormerShapeOnePoint = new ToolDormerShapeOnePoint(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow1"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeOnePoint, true);
 			}
 		}
@@ -469,7 +469,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				eDormerTypes edormerTypes = eDormerTypes.Gable;
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeTwoPoints toolDormerShapeTwoPoints = new ToolDormerShapeTwoPoints(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow2Points"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
+				ToolDormerShapeTwoPoints toolDormerShapeTwoPoints = new ToolDormerShapeTwoPoints(view.Document, view.ActiveFoil, ResourceHelper.GetString("DormerHow2Points"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeTwoPoints, true);
 			}
 		}
@@ -480,7 +480,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				eDormerTypes edormerTypes = eDormerTypes.Gable;
 				edormerTypes = RoofConstruction.findDormerType(a_guidToolId, edormerTypes);
-				ToolDormerShapeRelative toolDormerShapeRelative = new ToolDormerShapeRelative(view.Document, view.ActiveFoil, ResourceHelper.GetString("strHowPlaceReference"), null, Tool.ExclusiveMode.Nestable, edormerTypes);
+				ToolDormerShapeRelative toolDormerShapeRelative = new ToolDormerShapeRelative(view.Document, view.ActiveFoil, ResourceHelper.GetString("strHowPlaceReference"), null, Tool.ExclusiveMode.Nonexclusive, edormerTypes);
 				view.Document.ToolStack.Push(toolDormerShapeRelative, true);
 			}
 		}
@@ -902,7 +902,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				if (xmlroofImport.OpenAndCreate())
 				{
 					string strText = ResourceHelper.GetString("strXML_Import_SDS");
-					flag2 = document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, strText);
+					flag2 = document.DocUndoManager.OpenEntry(UndoManager.UndoType.AddObject, strText);
 					List<BaseWall> wallList = xmlroofImport.WallList;
 					if (wallList != null && wallList.Count > 0)
 					{
@@ -913,7 +913,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 								document.DocUndoManager.AddElement(baseWall);
 								// Each object is added to the open undo entry first and inserted
 								// with DontUndo, so the whole import undoes as one step.
-								document.Insert(baseWall, activeFoil, Document.UndoMode.None);
+								document.Insert(baseWall, activeFoil, Document.UndoMode.DontUndo);
 							}
 						}
 					}
@@ -926,7 +926,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						AECEvents.FireOnInsertBaseObject(baseRoofShape, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofShape.ConstructSolidGeometryEx(true, true);
 						document.DocUndoManager.AddElement(baseRoofShape);
-						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.None);
+						a_iView.Document.Insert(baseRoofShape, a_iView.ActiveFoil, Document.UndoMode.DontUndo);
 					}
 					BaseRoofMergeGroup baseRoofMergeGroup = xmlroofImport.RoofObject as BaseRoofMergeGroup;
 					if (baseRoofMergeGroup != null)
@@ -935,7 +935,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						AECEvents.FireOnInsertBaseObject(baseRoofMergeGroup, new AECEventArgs(null, eAECEventArgsDescription.NoDescription));
 						baseRoofMergeGroup.ConstructSolidGeometryEx(true);
 						document.DocUndoManager.AddElement(baseRoofMergeGroup);
-						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.None);
+						a_iView.Document.Insert(baseRoofMergeGroup, a_iView.ActiveFoil, Document.UndoMode.DontUndo);
 					}
 				}
 			}

@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		{
 			this.settings = settings;
 			// The tool always runs exclusively, whatever exclusiveMode was passed in.
-			exclusivityMode = ExclusiveMode.Exclusive;
+			exclusivityMode = ExclusiveMode.eFull;
 			BFoilAEC bFoilAEC = this.foil as BFoilAEC;
 			startViewMap = viewMap;
 			if (bFoilAEC != null)
@@ -252,14 +252,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			bool flag = settings.TargetDoc.DisableAllViewMans(ViewManEnableToggleFlags.None);
 			try
 			{
-				settings.TargetDoc.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
+				settings.TargetDoc.DocUndoManager.OpenEntry(UndoManager.UndoType.eRegisterExecution, Torvolio.CaltaRa.ResourceHelper.GetString("strBuildingSingular"));
 				BEnvironment environment = AECManager.GetEnvironment(settings.TargetDoc);
 				// A new project reuses its existing current building; otherwise a fresh building
 				// is inserted and registered.
 				BBuilding bBuilding = settings.NewProject ? environment.CurrentBuilding : new BBuilding(settings.TargetDoc, environment);
 				if (!settings.NewProject)
 				{
-					settings.TargetDoc.Insert(bBuilding, environment.Foil, Document.UndoMode.None);
+					settings.TargetDoc.Insert(bBuilding, environment.Foil, Document.UndoMode.eNoUndo);
 					environment.AddBuilding(bBuilding);
 				}
 				Dictionary<BaseObject, Guid> dictionary = new Dictionary<BaseObject, Guid>();

@@ -368,7 +368,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             {
                 #region Check Target's Building, Level, and Foils
 
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed,ResourceHelper.GetString("strBuildingSingular"));
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.WriteAccessOpened,ResourceHelper.GetString("strBuildingSingular"));
                 StoryProperties clonedProperties = new StoryProperties();
 
                 clonedProperties.CopyValuesFrom(story.Props);
@@ -381,7 +381,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 if(!settings.ChangeProject || (settings.ChangeProject && settings.NewBuilding))
                 {
                     building = new BBuilding(document, @env);
-                    document.Insert(building, @env.Foil, Document.UndoMode.None);
+                    document.Insert(building, @env.Foil, Document.UndoMode.CanNotUndo);
 
                     @env.AddBuilding(building);
                     @env.CurrentBuilding = building;

@@ -100,10 +100,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
         public WindowConstructionTool(Document doc, BFoil foil, InsertionDirection insertionDir)
             : base(doc, foil, ResourceHelper.GetString("strWindowConstruction"), 
-            null, ExclusiveMode.Exclusive,
+            null, ExclusiveMode.Active,
                 1, insertionDir)
         {
-            adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
+            adjustAtObjectFlags = SnapOnObjectFlags.RepresentantPoint;
         }
 
         #endregion
@@ -303,7 +303,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
                 // The whole placement is recorded as one undo entry, so the insert itself uses
                 // NoUndo to avoid a second, nested entry.
-                document.Insert(window, foil, Document.UndoMode.None);
+                document.Insert(window, foil, Document.UndoMode.NoUndo);
                 InsertionWall.AddChildElement(window, false);
                 if (sillText != null)
                 {

@@ -49,7 +49,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// <param name="foil">Die Foil auf die das Objekt erstellt wird.</param>
         /// <param name="insertionDir">The insertion direction of the window.</param>
         public WindowTool (Document doc,BFoil foil, InsertionDirection insertionDir):
-            base(doc,foil,ResourceHelper.GetString("strWindow"),null,ExclusiveMode.Exclusive,1,insertionDir)
+            base(doc,foil,ResourceHelper.GetString("strWindow"),null,ExclusiveMode.normal,1,insertionDir)
         {		
            
             // A single selected object that shows measure lines is deselected, presumably so its
@@ -289,7 +289,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             {
                 // Everything from here to CloseEntry forms one grouped undo entry, so inserting
                 // the window, its sill text and its wall link is undone as a single step.
-                document.DocUndoManager.OpenEntry(UndoManager.UndoType.GroupObjects,undoText);
+                document.DocUndoManager.OpenEntry(UndoManager.UndoType.grouping,undoText);
 
                 // zwischenzeitlich Parent auf null setzen
                 // (wegen Transformation sonst Verschiebung der gesamten Wand)
@@ -337,7 +337,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     }
                 }
 
-                document.Insert(win,this.foil, Document.UndoMode.CreateItem);
+                document.Insert(win,this.foil, Document.UndoMode.undoable);
                 InsertionWall.AddChildElement(win, false);
 
                 if (blockText != null)

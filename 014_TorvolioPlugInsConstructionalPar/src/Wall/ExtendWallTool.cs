@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public ExtendWallTool(Document doc, BFoil foil, string undoText, bool showOptionsControl)
             : base(doc, foil, undoText, ChooseType.AllTypes)
         {
-            exclusivityMode = ExclusiveMode.Exclusive;
+            exclusivityMode = ExclusiveMode.Single;
             hasToolControlHint = showOptionsControl;
             // Swaps the generic choose-object constraint for the extend-wall one so snapping
             // follows the extend rules.
@@ -196,7 +196,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     }
                 }
                 // From now on snapping targets only start and end points of objects.
-                adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Vertex;
+                adjustAtObjectFlags = SnapOnObjectFlags.StartPoint | SnapOnObjectFlags.EndPoint;
                 return Result.GoOn;
             }
             // Im Nachhinein neuer Endpunkt für die Wand

@@ -128,7 +128,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             disableCoordinateConstruction = freezeInput;
             if (cursorType == CursorType.TwoPointsSequenced || freezeInput)
 			{
-				this.flags |= Tool.ToolFlags.DoneByEnter;
+				this.flags |= Tool.ToolFlags.CONTEXT_HELP_ENABLED;
 				if (!numericRefinish)
 				{
 					if (!parallel)
@@ -589,7 +589,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// the change shows.
 				if (this.numericRefinish)
 				{
-                    document.Insert(baseWall, foilNode, Document.UndoMode.None);
+                    document.Insert(baseWall, foilNode, Document.UndoMode.NONE);
 					BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
 					WallIntersector.AddOneWall(baseWall, foil, IntersectionMode.Never, true, false, baseObjectCollList);
 					foreach (IBaseObject current in baseObjectCollList)
@@ -619,7 +619,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if ((baseWall != null) && (document.FindBaseObjectByGuid(baseWall.ObjectGuid) != null))
                 {
                     document.DocUndoManager.RemoveOneEntry();
-                    document.Remove(baseWall, Document.UndoMode.None);
+                    document.Remove(baseWall, Document.UndoMode.NONE);
                     if (this.theCursorType == WallTool.CursorType.TwoPointsSequenced)
                     {
                         count = 1;
@@ -642,7 +642,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 return;
             }
-            NumInputWallTool numInputWallTool = new NumInputWallTool(document, foil, null, null, Tool.ExclusiveMode.Exclusive, this);
+            NumInputWallTool numInputWallTool = new NumInputWallTool(document, foil, null, null, Tool.ExclusiveMode.MODAL, this);
             ToolStack toolStack = document.ToolStack;
             if (toolStack != null)
             {
@@ -767,7 +767,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				this.finishResult = Tool.Result.Done;
 				foreach (BaseWall baseWall in this.walls)
 				{
-					this.document.Remove(baseWall, Document.UndoMode.None);
+					this.document.Remove(baseWall, Document.UndoMode.NONE);
 				}
 				Form viewForm = this.currentViewMap.View as Form;
 				if (viewForm != null)

@@ -50,14 +50,14 @@ namespace GridTools
         private Vector3 dirYOld = new Vector3(Vector3.unitY);
 
         public GridOriginTool(Document doc, BFoil foil, eCursorGridOriginType type) :
-            base(doc, foil, Strings.strToolSetOrigin, null, Tool.ExclusiveMode.Exclusive)
+            base(doc, foil, Strings.strToolSetOrigin, null, Tool.ExclusiveMode.None)
         {
             restrictToWorkingPlane = false;
             cursorType = type;
         }
 
         public GridOriginTool(Document doc, BFoil foil, eCursorGridOriginType type, string undoText) :
-            base(doc, foil, undoText, null, Tool.ExclusiveMode.Exclusive)
+            base(doc, foil, undoText, null, Tool.ExclusiveMode.None)
         {
             restrictToWorkingPlane = false;
             cursorType = type;
@@ -115,7 +115,7 @@ namespace GridTools
             {
                 running = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
 
-                document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Changed,
+                document.DocUndoManager.AddOneEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.GeometryModification,
                                                     referenceArea, undoText);
 
                 referenceArea.RemoveTreeFromDocument(TreeArgs.defaultTreeArgs);

@@ -246,7 +246,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         /// Creates a new tool.
         /// </summary>
         public ToolCreateContour(Document doc, BFoil foil, BaseObject sourceObject)
-            : base(doc, foil, null, null, ExclusiveMode.Exclusive)
+            : base(doc, foil, null, null, ExclusiveMode.SingleShot)
         {
 			// Only perform this tool within a 2D-view.
 			restrictToStartViewMap=true;
@@ -640,11 +640,11 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				// Delete the source objects in an undo entry.
 				string createCompleteUndoText = string.Format ("{0} ({1} 1//2)", toolText, stepText);
 				// Step one records the removal of every chained object in one undoable entry.
-				document.DocUndoManager.OpenEntry (UndoManager.UndoType.Deleted, createCompleteUndoText, null, false);
+				document.DocUndoManager.OpenEntry (UndoManager.UndoType.UndoRedo, createCompleteUndoText, null, false);
 				foreach (IBaseObject iObj in collSegments)
 				{
 					BaseObject bObj=iObj as BaseObject;
-					document.Remove (bObj, Document.UndoMode.CreateItem);
+					document.Remove (bObj, Document.UndoMode.Record);
 				}
 				document.DocUndoManager.CloseEntry ();
 

@@ -418,7 +418,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					if(resultingList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
 
 						for(int i = 1; i < resultingList.Count; i++)
 						{
@@ -427,7 +427,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 							clone.StartPoint.CopyValuesFrom(resultingInWC.p1);
 							clone.EndPoint.CopyValuesFrom(resultingInWC.p2);
 
-							document.Insert(clone, foil, Document.UndoMode.CreateItem);
+							document.Insert(clone, foil, Document.UndoMode.Add);
 						}
 
 						document.DocUndoManager.CloseEntry();
@@ -458,14 +458,14 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 					if(polyList.Count > 1)
 					{
-						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Inserted, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
+						document.DocUndoManager.OpenEntry(UndoManager.UndoType.Add, string.Format("{0} ({1} 2//2)", steptext, steptext2), null);
 
 						for(int i = 1; i < polyList.Count; i++)
 						{
 							BasePoly clone = (BasePoly)(poly.Clone());
 							clone.Polygon.CopyValuesFrom(viewMan.ViewManCtoWC(new Poly3(polyList[i])));
 
-							document.Insert(clone, foil, Document.UndoMode.CreateItem);
+							document.Insert(clone, foil, Document.UndoMode.Add);
 						}
 
 						document.DocUndoManager.CloseEntry();

@@ -36,7 +36,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         /// <param name="subject">First operand, may be null</param>
         public BooleanTool(Document doc, BFoil foil, BooleanOperation booleanOperation, BaseSolidConstruction subject) : base(doc, foil, GetUndoText(booleanOperation))
         {
-            exclusivityMode = ExclusiveMode.Exclusive;
+            exclusivityMode = ExclusiveMode.ExclusiveToSplines;
             operation = booleanOperation;
             // Merge may collect many operands, so the list starts with room for 8; other
             // operations take a single second operand.
@@ -236,21 +236,21 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 string newText = $"{undoText} ({stepText} 1//2)";
                 // Removal and insertion are two separate undo entries, labelled as steps 1 and 2
                 // of the same tool.
-                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Deleted, newText, null, false);
+                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Delete, newText, null, false);
 
                 // Remove operand objects from document
-                document.Remove(firstOperand, Document.UndoMode.CreateItem);
+                document.Remove(firstOperand, Document.UndoMode.WithUndo);
 
                 foreach (BaseSolidConstruction item in otherOperands)
                 {
-                    document.Remove(item, Document.UndoMode.CreateItem);
+                    document.Remove(item, Document.UndoMode.WithUndo);
                 }
 
                 document.DocUndoManager.CloseEntry();
                 
                 // Insert operation result
-                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Inserted, $"{undoText} ({stepText} 2//2)", null, false);
-                document.Insert(newOp, foil, Document.UndoMode.CreateItem);
+                document.DocUndoManager.OpenEntry(Torvolio.CyCore.UndoRedo.UndoManager.UndoType.Insert, $"{undoText} ({stepText} 2//2)", null, false);
+                document.Insert(newOp, foil, Document.UndoMode.WithUndo);
                 document.DocUndoManager.CloseEntry();
             }
             finally

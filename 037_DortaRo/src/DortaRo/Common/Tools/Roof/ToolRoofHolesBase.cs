@@ -73,7 +73,7 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolRoofHolesBase(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.loop, ToolPolygon.PolyType.open)
     {
       this.restrictToWorkingPlane = false;
       // Shared default opening properties are used when they exist. Otherwise fresh defaults are
@@ -187,7 +187,7 @@ namespace DortaRo.Common.Tools.Roof
         ((AECElement) roofOpening).Parent = (IAECElement) baseRoofCrease;
         ((AECElement) roofOpening).InitDelegates(TreeMutationReason.Inserted);
         ((AECElement) baseRoofCrease).InitDelegates(TreeMutationReason.Inserted);
-        ((AECElement) baseRoofCrease).InsertBough((AECElement) roofOpening, Document.UndoMode.CreateItem);
+        ((AECElement) baseRoofCrease).InsertBough((AECElement) roofOpening, Document.UndoMode.addElement);
         return true;
       }
       catch (Exception ex)
@@ -221,9 +221,9 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofsInDifferentFoils(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._cntMaxRoofs = cntMaxFaces;
       this.CreateRoofSurfaceBufferForAllFoils(true);
       if (cursor == null)
@@ -282,9 +282,9 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofs(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._cntMaxRoofs = cntMaxFaces;
       this.CreateRoofSufaceBuffer(true);
       if (cursor == null)
@@ -343,9 +343,9 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolSelectRoofSurfaces(Document doc, BFoil foil, Tool calledTool, string undoText, Cursor cursor, int cntMaxFaces)
-      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, cursor, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._cntMaxFaces = cntMaxFaces;
       this.CreateRoofSufaceBuffer(true);
       if (cursor == null)
@@ -433,9 +433,9 @@ namespace DortaRo.Common.Tools.Roof
     }
 
     public ToolRoofVerge(Document doc, BFoil foil, string undoText)
-      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.Exclusive, ToolPolygon.PolyType.Open)
+      : base(doc, foil, undoText, (Cursor) null, Tool.ExclusiveMode.standard, ToolPolygon.PolyType.open)
     {
-      this.flags = Tool.ToolFlags.DoneByEnter;
+      this.flags = Tool.ToolFlags.autoTransferPoint;
       this._roofDraggProperties = (RoofDraggMainProperties) Application.BaseProps.FindBaseProperties(typeof (RoofDraggMainProperties), 0);
       if (this._roofDraggProperties == null)
       {
