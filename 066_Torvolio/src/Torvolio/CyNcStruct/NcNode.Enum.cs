@@ -104,6 +104,19 @@ namespace Torvolio.CyNcStruct
 		/// <summary>
 		/// (4) additions to the current branch
 		/// </summary>
-  	eAddNode		=4
+  	eAddNode		=4,
+		/// <summary>Names the first commit's CAM parameter classes set; each has its own value.</summary>
+		Difference	= 5,
+		eDiff	= 6,
+		Minus	= 7,
+		CUT	= 8,
+		INTERSECT	= 9,
+		DIFF	= 10,
+		ADD	= 11,
+		subtract	= 12,
+		plus	= 13,
+		cut	= 14,
+		Plus	= 15,
+		SUB	= 16
 	}
 }

@@ -40,7 +40,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Birdmouths
                 // rotation before it.
                 oCut.Movements.Add(new NcMovementTranslation("&B/COS(90-0.5*&Wi)", "0", "0"));
                 // Subtracted from oBrick inside the child node.
-                oCut.BooleanOperation = eBooleanOperation.eDifference;
+                oCut.BooleanOperation = eBooleanOperation.eDiff;
                 oDiff.Solids.Add(oCut);
 
                 //PARAMETER
@@ -79,7 +79,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Birdmouths
                 oDiff.Movements.Add(new NcMovementMirrow("&RL", "0", "0"));
                 oDiff.Movements.Add(new NcMovementMirrow("0", "&RL", "0"));
                 oDiff.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "&HGl"));
-                oDiff.BooleanOperation = eBooleanOperation.eDifference;
+                oDiff.BooleanOperation = eBooleanOperation.eDiff;
 
                 oNC.Clients.Add(oDiff);
                 return oNC;

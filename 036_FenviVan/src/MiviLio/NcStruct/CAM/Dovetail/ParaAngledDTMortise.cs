@@ -43,7 +43,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
                     "&Radius1", "&Radius2", "&Alpha", "&Dicke", "6" , "&LT");
                 dovetailSolid2.Movements.Add(new NcMovementTranslation("-0.5*(&Laenge+&DSize*(&Laenge==0))", "0", "0.5*&Dicke"));
            
-                dovetailSolid2.BooleanOperation = eBooleanOperation.eUnion;
+                dovetailSolid2.BooleanOperation = eBooleanOperation.ADD;
            
             cnc_Orig.Solids.Add(dovetailSolid2);
             //------------------------------------------
@@ -78,7 +78,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
             cnc_Orig.Movements.Add(new NcMovementRotationGRAD("0", "0", "90-&Wi"));
             cnc_Orig.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY+&QM", "&Ver"));
             cnc_Orig.Movements.Add(new NcMovementRotationGRAD("0", "0", "&Lage*180"));        
-            cnc_Orig.BooleanOperation = eBooleanOperation.eDifference;    // Geometrie Object
+            cnc_Orig.BooleanOperation = eBooleanOperation.CUT;    // Geometrie Object
             cnc.Clients.Add(cnc_Orig);                     // The Objekts .. Node
 
                         return cnc;

@@ -30,7 +30,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
 
             FenviVan.MiviLio.NcStruct.Solids.SolidDovetail dovetailSolid = new FenviVan.MiviLio.NcStruct.Solids.SolidDovetail(cnc_Orig, "DOVETAIL",
                     "&Laenge+0.5*&DSize*(&Laenge==0)", "&Radius1", "&Radius2", "&Alpha", "&Dicke", "6");
-                dovetailSolid.BooleanOperation = eBooleanOperation.eDifference;
+                dovetailSolid.BooleanOperation = eBooleanOperation.CUT;
             
             cnc_Orig.Solids.Add(dovetailSolid);
             //------------------------------------------
@@ -67,7 +67,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
             cnc_Orig.Movements.Add(new NcMovementMirrow("&RL", "0", "0"));
 
                         
-            cnc_Orig.BooleanOperation = eBooleanOperation.eDifference;    // Geometrie Object
+            cnc_Orig.BooleanOperation = eBooleanOperation.CUT;    // Geometrie Object
             cnc.Clients.Add(cnc_Orig);                     // The Objekts .. Node
             return cnc;
         }

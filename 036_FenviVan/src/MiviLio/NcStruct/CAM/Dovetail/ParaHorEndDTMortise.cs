@@ -74,7 +74,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
                 // Mirrors when RL is 0, the opposite condition from ParaBirdmouth,
                 // ParaHipRafterBrdMth and ParaVerDovetail.
                 oDiff.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-                oDiff.BooleanOperation = eBooleanOperation.eDifference;
+                oDiff.BooleanOperation = eBooleanOperation.eDiff;
 
                 oNC.Clients.Add(oDiff);
                 return oNC;

@@ -33,7 +33,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
                                     "&Radius1", "&Radius2", "&Alpha", "&Dicke","6");
 
                 // A second eDiff inside a node that is itself eDiff.
-                oDoveTail.BooleanOperation = eBooleanOperation.eDifference;
+                oDoveTail.BooleanOperation = eBooleanOperation.eDiff;
                 oDiff.Solids.Add(oDoveTail);
 
                 //PARAMETER
@@ -66,7 +66,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
                 oDiff.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "&Abs"));
                 // The RL mirror runs last, after all placement.
                 oDiff.Movements.Add(new NcMovementMirrow("&RL", "0", "0"));
-                oDiff.BooleanOperation = eBooleanOperation.eDifference;
+                oDiff.BooleanOperation = eBooleanOperation.eDiff;
 
                 oNC.Clients.Add(oDiff);
                 return oNC;

@@ -68,7 +68,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
                 // 0.11.
                 oDiff.Movements.Add(new NcMovementTranslation("0", "(0.5*(&DSize-&WY)+&Abs)", "&Ver"));
                 oDiff.Movements.Add(new NcMovementMirrow("0", "&Lage", "0"));
-                oDiff.BooleanOperation = eBooleanOperation.eDifference;
+                oDiff.BooleanOperation = eBooleanOperation.eDiff;
 
                 oNC.Clients.Add(oDiff);
                 return oNC;

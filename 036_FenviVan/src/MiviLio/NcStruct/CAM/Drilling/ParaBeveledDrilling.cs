@@ -51,7 +51,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
          CSSolidZ1.Movements.Add(new NcMovementTranslation("0.5*&STA-1", "0", "0"));
          CSSolidZ1.Movements.Add(new NcMovementRotationGRAD("0", "90", "0"));
 
-         CSSolidZ1.BooleanOperation = eBooleanOperation.eUnion; 
+         CSSolidZ1.BooleanOperation = eBooleanOperation.ADD; 
          cnc_Orig.Solids.Add(CSSolidZ1);
          }
          if (dCSDepth > 0.00001)
@@ -65,7 +65,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
          CSSolidZ2.Movements.Add(new NcMovementTranslation("-2*&Qm2", "0", "0"));
          CSSolidZ2.Movements.Add(new NcMovementRotationGRAD("0", "90", "0"));
 
-         CSSolidZ2.BooleanOperation = eBooleanOperation.eUnion; 
+         CSSolidZ2.BooleanOperation = eBooleanOperation.ADD; 
          cnc_Orig.Solids.Add(CSSolidZ2);
          }
       
@@ -112,7 +112,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
 		cnc_Orig.Movements.Add(new NcMovementRotationGRAD("0", "&Wi","0"));
         cnc_Orig.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0"));
 
-        cnc_Orig.BooleanOperation = eBooleanOperation.eDifference;    // Geometrie Object
+        cnc_Orig.BooleanOperation = eBooleanOperation.CUT;    // Geometrie Object
 
         cnc.Clients.Add(cnc_Orig);                     // The Objekts .. Node
         return cnc;

@@ -68,7 +68,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.HouseLapJoints
                 // solid.
                 plumbDiff.Movements.Add(new NcMovementRotationGRAD("0", "0", "-&W"));
                 plumbDiff.Movements.Add(new NcMovementTranslation("0", "-&WY*0.5", "0"));
-                plumbDiff.BooleanOperation = eBooleanOperation.eUnion;
+                plumbDiff.BooleanOperation = eBooleanOperation.plus;
 
                 m_CncStruct.Clients.Add(plumbDiff);
 

@@ -83,7 +83,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					// opposite end of the beam, and the same condition closes every solid's
 					// movement list.
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.eDifference;
+					oBrick.BooleanOperation = eBooleanOperation.Difference;
 					cnc_diff.Solids.Add(oBrick);
 
 					// The end bodies are added only when the processing length is above the
@@ -99,7 +99,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "&T*sin(45)", "-&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -107,7 +107,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "&T*sin(45)", "-&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -128,7 +128,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						// chamfer.
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -138,7 +138,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("-45", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 				}
@@ -154,7 +154,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-(0.5*&DSize)*sin(45)", "-(0.5*&DSize)*cos(45)"));
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "-0.5*&HZ+&T"));
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.eDifference;
+					oBrick.BooleanOperation = eBooleanOperation.Difference;
 					cnc_diff.Solids.Add(oBrick);
 
 					if (iFeed == 0 && dProcessingLength > 0.00001)
@@ -164,7 +164,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "-&T*sin(45)", "-&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -172,7 +172,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "-&T*sin(45)", "-&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -185,7 +185,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil.Movements.Add(new NcMovementRotationGRAD("45", "0", "0"));
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -195,7 +195,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("45", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "-0.5*&WY", "-0.5*&HZ+&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 				}
@@ -208,7 +208,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-(0.5*&DSize)*sin(45)", "(0.5*&DSize)*cos(45)"));
 					oBrick.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0.5*&HZ-&T"));
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.eDifference;
+					oBrick.BooleanOperation = eBooleanOperation.Difference;
 					cnc_diff.Solids.Add(oBrick);
 
 
@@ -219,7 +219,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "-&T*sin(45)", "&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0.5*&HZ-&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -227,7 +227,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "-&T*sin(45)", "&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0.5*&HZ-&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -240,7 +240,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil.Movements.Add(new NcMovementRotationGRAD("135", "0", "0"));
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "-0.5*&WY", "0.5*&HZ-&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -250,7 +250,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("135", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "-0.5*&WY", "0.5*&HZ-&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 
@@ -264,7 +264,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 					oBrick.Movements.Add(new NcMovementTranslation("0", "(0.5*&DSize)*sin(45)", "(0.5*&DSize)*cos(45)"));
 					oBrick.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "0.5*&HZ-&T"));
 					oBrick.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-					oBrick.BooleanOperation = eBooleanOperation.eDifference;
+					oBrick.BooleanOperation = eBooleanOperation.Difference;
 					cnc_diff.Solids.Add(oBrick);
 
 					if (iFeed == 0 && dProcessingLength > 0.00001)
@@ -274,7 +274,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl.Movements.Add(new NcMovementTranslation("&T", "&T*sin(45)", "&T*cos(45)"));
 						oZyl.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "0.5*&HZ-&T"));
 						oZyl.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl);
 
 						var oZyl2 = new SolidZylinder(oCNC, "ZYLINDER", "&DSize", "&T", "8");
@@ -282,7 +282,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oZyl2.Movements.Add(new NcMovementTranslation("&T+&Lae", "&T*sin(45)", "&T*cos(45)"));
 						oZyl2.Movements.Add(new NcMovementTranslation("0", "0.5*&WY", "0.5*&HZ-&T"));
 						oZyl2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oZyl2.BooleanOperation = eBooleanOperation.eDifference;
+						oZyl2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oZyl2);
 					}
 
@@ -295,7 +295,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil.Movements.Add(new NcMovementRotationGRAD("-135", "0", "0"));
 						oKeil.Movements.Add(new NcMovementTranslation("&T*cos(45)", "0.5*&WY", "0.5*&HZ-&T"));
 						oKeil.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil);
 
 						var oKeil2 = new SolidBrick(cnc_diff, "BRICK", "&DSIZE*cos(45)", "&DSIZE", "&DSize*cos(45)");
@@ -305,7 +305,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 						oKeil2.Movements.Add(new NcMovementRotationGRAD("-135", "0", "0"));
 						oKeil2.Movements.Add(new NcMovementTranslation("&T*cos(45)+&Lae", "0.5*&WY", "0.5*&HZ-&T"));
 						oKeil2.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-						oKeil2.BooleanOperation = eBooleanOperation.eDifference;
+						oKeil2.BooleanOperation = eBooleanOperation.Difference;
 						cnc_diff.Solids.Add(oKeil2);
 					}
 
@@ -330,7 +330,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LengthProcessing
 
 				// The child is itself a difference, so its solids are taken away from the part
 				// rather than added.
-				cnc_diff.BooleanOperation = eBooleanOperation.eDifference;
+				cnc_diff.BooleanOperation = eBooleanOperation.Difference;
 
 				oCNC.Clients.Add(cnc_diff);
 				return oCNC;

@@ -41,7 +41,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LogJoinery
 					// The bottom block is subtracted from the top block, so the cut is the result
 					// of their difference and not their union.
 					SolidBrick SolidBrick_2 = new SolidBrick(NcNode_Diff1, "BRICK", "&B",  "3*&Wy", "2*&Tu");
-						SolidBrick_2.BooleanOperation = eBooleanOperation.eDifference;
+						SolidBrick_2.BooleanOperation = eBooleanOperation.subtract;
 					NcNode_Diff1.Solids.Add(SolidBrick_2);
 				
 
@@ -63,7 +63,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LogJoinery
 							SolidBrick_3.Movements.Add(new NcMovementTranslation("-0.5*(&Bs-&B)", "-0.5*&Wy", "0.5*&HZ"));
 						}
 
-						SolidBrick_3.BooleanOperation = eBooleanOperation.eDifference;
+						SolidBrick_3.BooleanOperation = eBooleanOperation.subtract;
 					NcNode_Diff1.Solids.Add(SolidBrick_3);
 				
 
@@ -82,7 +82,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LogJoinery
 							SolidBrick_4.Movements.Add(new NcMovementTranslation("0.5*(&Bs-&B)", "0.5*&Wy", "0.5*&HZ"));
 						}
 
-						SolidBrick_4.BooleanOperation = eBooleanOperation.eDifference;
+						SolidBrick_4.BooleanOperation = eBooleanOperation.subtract;
 					NcNode_Diff1.Solids.Add(SolidBrick_4);
 
 
@@ -111,7 +111,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LogJoinery
 
 				// The whole child node is cut from the beam once its own solids have been
 				// combined.
-				NcNode_Diff1.BooleanOperation = eBooleanOperation.eDifference;
+				NcNode_Diff1.BooleanOperation = eBooleanOperation.cut;
 				NcNode_0.Clients.Add(NcNode_Diff1);
 
 				

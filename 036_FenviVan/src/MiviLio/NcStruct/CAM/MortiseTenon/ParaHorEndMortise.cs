@@ -45,7 +45,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         SolidTenon l_xSolidTenon = new SolidTenon(l_xChild, "TENON", "(&Laenge*(&Laenge!=0))+((&HZ1/sin(&Winkel)-2*&Ab)*(&Laenge==0))", "&Breite", "&DSize", l_strFlag);
         // Z offset sinks the tenon by Tiefe below the top of the DSize brick, which sits on Z=0.
         l_xSolidTenon.Movements.Add(new NcMovementTranslation("((-0.5*&Laenge)*(&Laenge!=0))-((0.5*(&HZ1/sin(&Winkel))-&Ab)*(&Laenge==0))", "0", "0.5*&DSize-&Tiefe"));
-        l_xSolidTenon.BooleanOperation = eBooleanOperation.eIntersection;
+        l_xSolidTenon.BooleanOperation = eBooleanOperation.INTERSECT;
         l_xChild.Solids.Add(l_xSolidTenon);
 
         l_xNew_CNC.Parameter.Add(new NcPara("RL", RL));
@@ -74,7 +74,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         l_xChild.Movements.Add(new NcMovementMirrow("&RL", "0", "0"));
         l_xChild.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0"));
 
-        l_xChild.BooleanOperation = eBooleanOperation.eIntersection;
+        l_xChild.BooleanOperation = eBooleanOperation.INTERSECT;
         l_xNew_CNC.Clients.Add(l_xChild);
 
         return l_xNew_CNC;

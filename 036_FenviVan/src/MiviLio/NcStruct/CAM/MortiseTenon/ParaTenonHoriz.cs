@@ -42,7 +42,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         // centre, not sunk below its top.
         l_xSolidTenon.Movements.Add(new NcMovementTranslation("((-0.5*&Laenge)*(&Laenge!=0))-((0.5*(&HZ1/sin(&Winkel))-&Ab)*(&Laenge==0))", "0", "-0.5*&DSize+&Tiefe"));
         // DIFF here, where the end mortise uses INTERSECT, keeps the material around the tenon.
-        l_xSolidTenon.BooleanOperation = eBooleanOperation.eDifference;
+        l_xSolidTenon.BooleanOperation = eBooleanOperation.DIFF;
         l_xChild.Solids.Add(l_xSolidTenon);
 
         l_xNew_CNC.Parameter.Add(new NcPara("RL", RL));
@@ -78,7 +78,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         // Last step: centre on half of WY after the mirror, so the offset is not mirrored.
         l_xChild.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0"));
 
-        l_xChild.BooleanOperation = eBooleanOperation.eDifference;
+        l_xChild.BooleanOperation = eBooleanOperation.DIFF;
         l_xNew_CNC.Clients.Add(l_xChild);
 
         return l_xNew_CNC;

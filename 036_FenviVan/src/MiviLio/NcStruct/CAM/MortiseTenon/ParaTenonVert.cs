@@ -37,7 +37,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         // Length is L, or HZ1-2*Ab when L is 0. For example, HZ1 0.12 and Ab 0.01 give 0.10.
         SolidTenon l_xSolidTenon = new SolidTenon(l_xChild, "TENON", "(&Laenge*(&Laenge!=0))+((&HZ1-2*&Ab)*(&Laenge==0))", "&Breite", "&DSize", l_strFlag);
         l_xSolidTenon.Movements.Add(new NcMovementTranslation("((-0.5*&Laenge)*(&Laenge!=0))-((0.5*&HZ1-&Ab)*(&Laenge==0))", "0", "-0.5*&DSize+&Tiefe"));
-        l_xSolidTenon.BooleanOperation = eBooleanOperation.eDifference;
+        l_xSolidTenon.BooleanOperation = eBooleanOperation.DIFF;
         l_xChild.Solids.Add(l_xSolidTenon);
 
         l_xNew_CNC.Parameter.Add(new NcPara("RL", RL));
@@ -67,7 +67,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         l_xChild.Movements.Add(new NcMovementMirrow("&RL", "0", "0"));
         l_xChild.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0"));
 
-        l_xChild.BooleanOperation = eBooleanOperation.eDifference;
+        l_xChild.BooleanOperation = eBooleanOperation.DIFF;
         l_xNew_CNC.Clients.Add(l_xChild);
 
         return l_xNew_CNC;

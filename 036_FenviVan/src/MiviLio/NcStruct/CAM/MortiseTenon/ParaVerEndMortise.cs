@@ -38,7 +38,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         // The tenon is sunk by Tiefe below the brick top, matching the horizontal end mortise.
         l_xSolidTenon.Movements.Add(new NcMovementTranslation("((-0.5*&Laenge)*(&Laenge!=0))-((0.5*&HZ1-&Ab)*(&Laenge==0))", "0", "0.5*&DSize-&Tiefe"));
 
-        l_xSolidTenon.BooleanOperation = eBooleanOperation.eIntersection;
+        l_xSolidTenon.BooleanOperation = eBooleanOperation.INTERSECT;
         l_xChild.Solids.Add(l_xSolidTenon);
 
         l_xNew_CNC.Parameter.Add(new NcPara("RL", RL));
@@ -65,7 +65,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
         l_xChild.Movements.Add(new NcMovementMirrow("&RL", "0", "0"));
         l_xChild.Movements.Add(new NcMovementTranslation("0", "-0.5*&WY", "0"));
 
-        l_xChild.BooleanOperation = eBooleanOperation.eIntersection;
+        l_xChild.BooleanOperation = eBooleanOperation.INTERSECT;
         l_xNew_CNC.Clients.Add(l_xChild);
 
         return l_xNew_CNC;

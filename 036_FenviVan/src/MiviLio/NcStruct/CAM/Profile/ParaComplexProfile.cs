@@ -58,7 +58,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
 					// mirror flips it.
 					solidComplex.Movements.Add(new Torvolio.CyNcStruct.NcMovementTranslation("0", "0", "&TA"));
                     solidComplex.Movements.Add(new Torvolio.CyNcStruct.NcMovementMirrow("&RL", "0", "0"));
-					solidComplex.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eDifference;
+					solidComplex.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Minus;
 					csNod0.Solids.Add(solidComplex);
 					return csNod0;
 				}

@@ -46,7 +46,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
 				
 				// Removing the second brick from the first leaves an L-shaped region around the
 				// centre of the radius.
-				csSolidElmntBrick.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eDifference;
+				csSolidElmntBrick.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Minus;
 				csNod1.Solids.Add(csSolidElmntBrick);
 
 				// 3rd brick
@@ -62,7 +62,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
 				
 				// The third brick and the cylinder are added back. Their union with the remainder
 				// forms the concave outline that the subtracted node cuts out.
-				csSolidElmntTri.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eUnion;
+				csSolidElmntTri.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Plus;
 				csNod1.Solids.Add(csSolidElmntTri);
 				
 				// 4th aka cylinder
@@ -76,7 +76,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
 				// moving origen to the point of radius minus offeset
 				csSolidElmntInner.Movements.Add(new Torvolio.CyNcStruct.NcMovementTranslation("&Radius+&Absatz", "0", "-&Radius-&Absatz" ));
 
-				csSolidElmntInner.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eUnion;
+				csSolidElmntInner.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Plus;
 				csNod1.Solids.Add(csSolidElmntInner);
 
 				// ********
@@ -99,7 +99,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
                 // comes after, so RL flips the node once it is placed.
                 csNod1.Movements.Add(new Torvolio.CyNcStruct.NcMovementTranslation("-&R-2*&Abs", "0", "&R+&Abs+&Tie" ));
                 csNod1.Movements.Add(new Torvolio.CyNcStruct.NcMovementMirrow("&RL", "0", "0"));
-				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eDifference;
+				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Minus;
 				csNod0.Clients.Add(csNod1);
 
 				return csNod0;

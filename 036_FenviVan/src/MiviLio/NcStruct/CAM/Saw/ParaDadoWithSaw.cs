@@ -124,7 +124,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Saw
 				// Centres the cut across the width WY.
 				csNod1.Movements.Add(new Torvolio.CyNcStruct.NcMovementTranslation("0" ,"-0.5*&WY" ,"0"));
 				
-				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eDifference;
+				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Minus;
 				csNod0.Clients.Add(csNod1);
 
 				return csNod0;

@@ -45,7 +45,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Shoulders {
                 // the shoulder that has already been placed.
                 csShoulderSolid.Movements.Add(new Torvolio.CyNcStruct.NcMovementMirrow("1", "0", "0"));
 
-                csShoulderSolid.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eDifference;
+                csShoulderSolid.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Minus;
                 csNod1.Solids.Add(csShoulderSolid);
 				
 				// ******
@@ -67,7 +67,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Shoulders {
 					csSolidTenon.Movements.Add(new Torvolio.CyNcStruct.NcMovementRotationGRAD			("0", "(180-90-&WiA)+atan(&T1A/((&HoeA/sin(&WiA))-(&T1A/(tan((180-&WiA)/2)))))", "0"));
 					
 					csSolidTenon.Movements.Add(new Torvolio.CyNcStruct.NcMovementTranslation				("(&HoeA/tan(&WiA))", "0", "0"));
-					csSolidTenon.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eUnion;
+					csSolidTenon.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Plus;
 					csNod1.Solids.Add(csSolidTenon);
 				}
 				
@@ -106,7 +106,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Shoulders {
 				// RL leaves it as it is.
 				csNod1.Movements.Add(new Torvolio.CyNcStruct.NcMovementRotationGRAD("0", "0", "(&RL==0)*180"));	
 
-				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.eDifference;
+				csNod1.BooleanOperation = Torvolio.CyNcStruct.eBooleanOperation.Minus;
 				csNod0.Clients.Add(csNod1);
 
 				return csNod0;

@@ -60,7 +60,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Shoulders
                     moTen.Movements.Add(new NcMovementTranslation("(&HZ/tan(&Wi))", "0", "0"));
                     // Mirroring is the inverse of the shoulder's, because it tests RL==0.
                     moTen.Movements.Add(new NcMovementMirrow("(&RL==0)", "0", "0"));
-                    moTen.BooleanOperation = eBooleanOperation.eDifference;
+                    moTen.BooleanOperation = eBooleanOperation.SUB;
                     cncDiff.Solids.Add(moTen);
                 }
 
@@ -88,7 +88,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Shoulders
                 cncDiff.Parameter.Add(new NcPara("Fu",0.0,"&Fu"));
 
                 // The whole diff node is subtracted from the timber.
-                cncDiff.BooleanOperation = eBooleanOperation.eDifference;
+                cncDiff.BooleanOperation = eBooleanOperation.SUB;
 
                 cnc.Clients.Add(cncDiff);
         
