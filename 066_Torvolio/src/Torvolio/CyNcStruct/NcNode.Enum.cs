@@ -22,7 +22,14 @@ namespace Torvolio.CyNcStruct
 		/// <summary>(5) front</summary>
 		eFront		= 5, 
 		/// <summary>(6) back</summary>
-		eBack		= 6
+		eBack		= 6,
+		/// <summary>Pages the first commit's beam page, panels, CAM parameters and roof bill of quantities name; each has its own value.</summary>
+		eLoc_Pkt	= 7,
+		ePageZ		= 8,
+		ePage4Side	= 9,
+		Front		= 10,
+		Cross		= 11,
+		none		= 12
 	}
 
 	/// <summary>
@@ -117,6 +124,7 @@ namespace Torvolio.CyNcStruct
 		plus	= 13,
 		cut	= 14,
 		Plus	= 15,
-		SUB	= 16
+		SUB	= 16,
+		eMin	= 17
 	}
 }

@@ -784,7 +784,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                     // changed.
                     mCutOutBeamProperties = mCutOutBeamOriginalComponent.NcBeamProperties.Clone() as AECNcNodeElementProperties;
                     Torvolio.CyNcStruct.NcNode bough = mProps.Bough;
-                    mBeamCenter = new NcPage(bough, Torvolio.CyNcStruct.eRefPageTyp.eCenter, true);
+                    mBeamCenter = new NcPage(bough, Torvolio.CyNcStruct.eRefPageTyp.eLoc_Pkt, true);
                     // The nine offsets are computed once, from the cross-section as it is at this
                     // point. Size changes made later in the dialog do not recompute them.
                     mTransformMatrix[0] = mProps.GetCrosssectionCenterMovement(0);

@@ -540,7 +540,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                 }
 
                 bool added = false;
-                NcPage pref = new NcPage(nc_bough, eRefPageTyp.eTop);
+                NcPage pref = new NcPage(nc_bough, eRefPageTyp.ePageZ);
                 Matrix4 page_matrix = new Matrix4(pref.matrixInvers);
                 Plane new_plane = new Plane(new Vector3(0, 0, 1), new Vector3(0, 0, 0));
                 // The pocket is extended by ext = 2.0 beyond both ends of the page Z size, so the
@@ -579,7 +579,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                                     axis.Add(pkt_base.MultPoint(new Vector3(-ext + pkt_len, 0, 0)));
 
                                     NcNode pkt1 = nc_bough.CreateBeamNode(true, "CNC_POLY", pkt_base, pkt_len, axis, pkt_poly);
-                                    pkt1.BooleanOperation = eBooleanOperation.eDifference;
+                                    pkt1.BooleanOperation = eBooleanOperation.eMin;
                                     pkt1.Typ = 9501;
                                 }
                             }
@@ -604,7 +604,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
         {
             try {
                 List<Poly3Ex> solidTopPlanes = new List<Poly3Ex>();
-                NcPage pref = new NcPage(this.Bough, eRefPageTyp.eTop);
+                NcPage pref = new NcPage(this.Bough, eRefPageTyp.ePageZ);
                 Vector3 origin = pref.matrix.Origin;
                 Plane currentTopPlane = new Plane(pref.matrix.MultNormalNotNormalize(new Vector3(0, 0, 1)) * -1, origin);
 
@@ -710,7 +710,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
 
         public Poly3 GetRectPoly(bool top) {
             try {
-                NcPage pref = new NcPage(Bough, eRefPageTyp.eTop);
+                NcPage pref = new NcPage(Bough, eRefPageTyp.ePage4Side);
                 RayXYZ ray = pref.GetRay(0, 0.5 * pref.sizeZ);
 
                 if (!top) {

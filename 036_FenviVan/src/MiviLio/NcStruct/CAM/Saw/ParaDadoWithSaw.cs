@@ -2,7 +2,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Saw
 {
 	public class ParaDadoWithSaw : Torvolio.CyNcStruct.CAM.CncSaws.ParaBaseSaw
     {
-		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
+		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Front;
 		
 		// 0 = by width
 		public int iMeasurement = 0;

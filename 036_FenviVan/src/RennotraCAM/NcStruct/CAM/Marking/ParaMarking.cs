@@ -34,7 +34,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Marking
             set { locPt.z = value; }
         }
         //-------------------------------------------------------------
-        public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
+        public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Cross;
         public NcNode New_CNC()
         {
             try

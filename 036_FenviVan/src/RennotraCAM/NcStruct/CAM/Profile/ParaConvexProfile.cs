@@ -89,7 +89,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Profile
             set { locPt.z = value; }
         }
         //-------------------------------------------------------------
-        public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
+        public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Cross;
         /// <summary>
         /// These defaults are in the same unit as the other lengths, so 0.020 is a depth and not a
         /// ratio.

@@ -29,7 +29,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Slot
             set { locPt.z = value; }
         }
         //-------------------------------------------------------------
-        public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
+        public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Cross;
         public double dMrtseLngth = 0.100;
         /// <summary>
         /// Depth and width default to 40 and 20 while the length defaults to 0.100, so the three

@@ -121,11 +121,11 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 NcNode nc = SolidObj.GetNcNodeRef(solid );
                 if (nc != null) {
                     if (string.Compare(nc.Name, "ShutteringBottom") == 0) {
-                        NcPage n = new NcPage(nc, eRefPageTyp.eNULL);
+                        NcPage n = new NcPage(nc, eRefPageTyp.none);
                         double d = n.sizeX * n.sizeY;
                         this.areaCorniceShutteringBottom += d;//m2
                     } else if (string.Compare(nc.Name, "VergeHORIBOARD") == 0) {
-                        NcPage n = new NcPage(nc, eRefPageTyp.eNULL);
+                        NcPage n = new NcPage(nc, eRefPageTyp.none);
                         double d = n.sizeX * n.sizeY;//below verge
                         this.areaCorniceShutteringVerge += d;//m2
                     }
