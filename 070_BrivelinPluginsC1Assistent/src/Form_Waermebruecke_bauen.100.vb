@@ -205,9 +205,9 @@ Partial Public Class Form_Waermebruecke_bauen
                 Masskette_einfuegen(PsiThermObj, Punkt(222), Punkt(223), -0.3, "AD")
 
             End If
-            Text_einfuegen(PsiThermObj, Punkt(210), My.Resources.Text_Beheizt, CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(PsiThermObj, Punkt(210), My.Resources.Text_Beheizt, CyGUI.Drawing.HAlignment.eHACenter)
 
-            Text_einfuegen(PsiThermObj, Punkt(212), My.Resources.Name_Auswahl_107_010, CyGUI.Drawing.HAlignment.Center)
+            Text_einfuegen(PsiThermObj, Punkt(212), My.Resources.Name_Auswahl_107_010, CyGUI.Drawing.HAlignment.eHACenter)
 
             ' Labels are drawn only when Beschriftung is True, and the field starts False.
             If Beschriftung = True Then

@@ -230,10 +230,10 @@ Partial Class Form_Waermebruecke_bauen
             ' --------------------------------------------------------------------------------------------------
 
             'Bauteil
-            Text_einfuegen(Detail, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Left)
+            Text_einfuegen(Detail, Punkt(210), My.Resources.Text_Beheizt, HAlignment.eHAlignment_Left)
 
             'Name
-            Text_einfuegen(Detail, Punkt(212), My.Resources.Name_Auswahl_109_001, HAlignment.Left)
+            Text_einfuegen(Detail, Punkt(212), My.Resources.Name_Auswahl_109_001, HAlignment.eHAlignment_Left)
 
             ' -- Fahnen
 

@@ -293,9 +293,9 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
             '===========================================================================
             '=== Text ============================================================================================================================
-            Call Text_einfuegen(DetailView, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Center)
-            Call Text_einfuegen(DetailView, Punkt(211), My.Resources.Text_Beheizt, HAlignment.Center)
-            Call Text_einfuegen(DetailView, Punkt(212), My.Resources.Name_Auswahl_116_013, HAlignment.Center)
+            Call Text_einfuegen(DetailView, Punkt(210), My.Resources.Text_Beheizt, HAlignment.eCenter)
+            Call Text_einfuegen(DetailView, Punkt(211), My.Resources.Text_Beheizt, HAlignment.eCenter)
+            Call Text_einfuegen(DetailView, Punkt(212), My.Resources.Name_Auswahl_116_013, HAlignment.eCenter)
 
             '=== Fahne einfügen =============================================================================================================
             If Beschriftung = True Then

@@ -384,9 +384,9 @@ Partial Public Class Form_Waermebruecke_bauen
             'Hinweisstext 
             '#################################################
 
-            Call Text_einfuegen(PsiThermView, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Center)
-            Call Text_einfuegen(PsiThermView, Punkt(211), My.Resources.Text_Beheizt, HAlignment.Center)
-            Call Text_einfuegen(PsiThermView, Punkt(212), My.Resources.Name_Auswahl_116_019, HAlignment.Center)
+            Call Text_einfuegen(PsiThermView, Punkt(210), My.Resources.Text_Beheizt, HAlignment.haCenter)
+            Call Text_einfuegen(PsiThermView, Punkt(211), My.Resources.Text_Beheizt, HAlignment.haCenter)
+            Call Text_einfuegen(PsiThermView, Punkt(212), My.Resources.Name_Auswahl_116_019, HAlignment.haCenter)
 
             '#################################################
             'Die Beschriftungen werden eingesetzt

@@ -274,7 +274,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Text_einfuegen(PSI_detail, Punkt(34), My.Resources.Text_Beheizt)                                                      'Beheizt Aussen
 
             'Text
-            Text_einfuegen(PSI_detail, Punkt(100), My.Resources.Name_Auswahl_41, CyGUI.Drawing.HAlignment.Center)        'Titel
+            Text_einfuegen(PSI_detail, Punkt(100), My.Resources.Name_Auswahl_41, CyGUI.Drawing.HAlignment.e1_HAlignCenter)        'Titel
 
             'Diese Koordinaten werden an die Wärmedämm-Funktion übergeben
             Daemmung_einfuegen(PSI_detail, Punkt(10), Punkt(9), Punkt(15))                                                      'Wärmedämmung am Fensterpolygon (eckige Ecke 2 Teile)

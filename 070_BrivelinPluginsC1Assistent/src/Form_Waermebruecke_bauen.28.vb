@@ -289,7 +289,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Masskette_einfuegen(R, Punkt(93), Punkt(92), -0.2, "AW")
             Masskette_einfuegen(R, Punkt(95), Punkt(94), -0.2, "AAW")
             Text_einfuegen(R, Punkt(90), My.Resources.Text_Beheizt)
-            Text_einfuegen(R, Punkt(100), My.Resources.Name_Auswahl_44, HAlignment.Left)
+            Text_einfuegen(R, Punkt(100), My.Resources.Name_Auswahl_44, HAlignment.HLinks)
 
             ' Each call hatches one insulation area, given by its four corners.
             Daemmung_einfuegen(R, Punkt(21), Punkt(24), Punkt(22), Punkt(23))

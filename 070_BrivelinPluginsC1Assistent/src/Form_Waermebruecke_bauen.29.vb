@@ -202,7 +202,7 @@ Partial Public Class Form_Waermebruecke_bauen
       Masskette_einfuegen(PsiThermObject, Punkt(93), Punkt(92), -0.2, "AW")
       Masskette_einfuegen(PsiThermObject, Punkt(95), Punkt(94), -0.2, "AAW")
       Text_einfuegen(PsiThermObject, Punkt(90), My.Resources.Text_Beheizt)
-      Text_einfuegen(PsiThermObject, Punkt(100), My.Resources.Name_Auswahl_45, CyGUI.Drawing.HAlignment.Center)
+      Text_einfuegen(PsiThermObject, Punkt(100), My.Resources.Name_Auswahl_45, CyGUI.Drawing.HAlignment.center)
       ' Insulation markings reuse the corners of the heat areas built from Punkt 17 to 20, 25 to
       ' 28 and 33 to 36.
       Daemmung_einfuegen(PsiThermObject, Punkt(17), Punkt(20), Punkt(18), Punkt(19))

@@ -264,7 +264,7 @@ Partial Public Class Form_Waermebruecke_bauen
 
 
         Text_einfuegen(_ThermDetail, Punkt(90), My.Resources.Text_Beheizt)
-        Text_einfuegen(_ThermDetail, Punkt(100), My.Resources.Name_Auswahl_52, CyGUI.Drawing.HAlignment.Center)
+        Text_einfuegen(_ThermDetail, Punkt(100), My.Resources.Name_Auswahl_52, CyGUI.Drawing.HAlignment.Middle)
 
         Daemmung_einfuegen(_ThermDetail, Punkt(24), Punkt(23), Punkt(19))
         Daemmung_einfuegen(_ThermDetail, Punkt(22), Punkt(21), Punkt(20))

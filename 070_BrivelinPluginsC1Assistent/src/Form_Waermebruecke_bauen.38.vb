@@ -242,7 +242,7 @@ Partial Public Class Form_Waermebruecke_bauen
             Text_einfuegen(psi_detail, Punkt(54), My.Resources.Text_Beheizt)
             Text_einfuegen(psi_detail, Punkt(55), My.Resources.Text_Beheizt)
             ' The name label is right-aligned (Far) to its anchor Punkt(100).
-            Text_einfuegen(psi_detail, Punkt(100), My.Resources.Name_Auswahl_70, CyGUI.Drawing.HAlignment.Right)
+            Text_einfuegen(psi_detail, Punkt(100), My.Resources.Name_Auswahl_70, CyGUI.Drawing.HAlignment.Far)
 
             ' Dämmbereich
             Daemmung_einfuegen(psi_detail, Punkt(35), Punkt(37), Punkt(36))

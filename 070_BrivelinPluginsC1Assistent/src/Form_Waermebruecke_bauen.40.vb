@@ -131,7 +131,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Text einfügen
         Text_einfuegen(psiDetailElement, Punkt(54), My.Resources.Resources.Text_Beheizt)
         Text_einfuegen(psiDetailElement, Punkt(55), My.Resources.Resources.Text_Beheizt)
-        Text_einfuegen(psiDetailElement, Punkt(100), My.Resources.Resources.Name_Auswahl_81, HAlignment.Center)
+        Text_einfuegen(psiDetailElement, Punkt(100), My.Resources.Resources.Name_Auswahl_81, HAlignment.Middle)
 
         ' Dämmung einfügen
         Daemmung_einfuegen(psiDetailElement, Punkt(16), Punkt(21), Punkt(17))
@@ -389,7 +389,7 @@ Partial Public Class Form_Waermebruecke_bauen
         ' Text einfügen
         Text_einfuegen(psiDetailElement, Punkt(54), My.Resources.Resources.Text_Beheizt)
         Text_einfuegen(psiDetailElement, Punkt(55), My.Resources.Resources.Text_Beheizt)
-        Text_einfuegen(psiDetailElement, Punkt(100), My.Resources.Resources.Name_Auswahl_82, HAlignment.Center)
+        Text_einfuegen(psiDetailElement, Punkt(100), My.Resources.Resources.Name_Auswahl_82, HAlignment.Middle)
 
         ' Dämmung einfügen
         Daemmung_einfuegen(psiDetailElement, Punkt(21), Punkt(17), Punkt(20))

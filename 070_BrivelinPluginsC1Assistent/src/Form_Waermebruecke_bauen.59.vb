@@ -217,9 +217,9 @@ Partial Public Class Form_Waermebruecke_bauen
 
 			End If
 
-			Text_einfuegen(newdetail, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Left)
-			Text_einfuegen(newdetail, Punkt(211), My.Resources.Text_Unbeheizt, HAlignment.Left)
-			Text_einfuegen(newdetail, Punkt(212), My.Resources.Name_Auswahl_101_005_unbeheizt, HAlignment.Left)
+			Text_einfuegen(newdetail, Punkt(210), My.Resources.Text_Beheizt, HAlignment.eHALeft)
+			Text_einfuegen(newdetail, Punkt(211), My.Resources.Text_Unbeheizt, HAlignment.eHALeft)
+			Text_einfuegen(newdetail, Punkt(212), My.Resources.Name_Auswahl_101_005_unbeheizt, HAlignment.eHALeft)
 
 			' Numbered flags are placed only when Beschriftung is set: numbers 1 to 3 with "SN", 4
 			' to 7 with "WO".

@@ -282,9 +282,9 @@ Partial Public Class Form_Waermebruecke_bauen
             End If
 
             'Bezeichnungen einfügen--------------------------------------------------------------------------------------------------------------------------------
-            Call Text_einfuegen(ThermHeatDetail, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Center)
-            Call Text_einfuegen(ThermHeatDetail, Punkt(211), My.Resources.Text_Unbeheizt, HAlignment.Center)
-            Call Text_einfuegen(ThermHeatDetail, Punkt(212), My.Resources.Name_Auswahl_101_014_unbeheizt, HAlignment.Center)
+            Call Text_einfuegen(ThermHeatDetail, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Centre)
+            Call Text_einfuegen(ThermHeatDetail, Punkt(211), My.Resources.Text_Unbeheizt, HAlignment.Centre)
+            Call Text_einfuegen(ThermHeatDetail, Punkt(212), My.Resources.Name_Auswahl_101_014_unbeheizt, HAlignment.Centre)
 
             'Fahnen einfügen----------------------------------------------------------------------------------------------------------------------------------------
             If Beschriftung = True Then

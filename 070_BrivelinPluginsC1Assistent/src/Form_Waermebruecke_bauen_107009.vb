@@ -189,10 +189,10 @@ Partial Public Class Form_Waermebruecke_bauen
                 Masskette_einfuegen(psiObj, Punkt(222), Punkt(223), -0.3, "AD")
             End If
             ' Texte anfügen
-            Text_einfuegen(psiObj, Punkt(210), My.Resources.Text_Beheizt, HAlignment.Center)
+            Text_einfuegen(psiObj, Punkt(210), My.Resources.Text_Beheizt, HAlignment.enmCenter)
             ' Both texts are centred on points from the dimension step: one in the middle of the
             ' wall area, one 0.5 above the reveal.
-            Text_einfuegen(psiObj, Punkt(212), My.Resources.Name_Auswahl_107_009, HAlignment.Center)
+            Text_einfuegen(psiObj, Punkt(212), My.Resources.Name_Auswahl_107_009, HAlignment.enmCenter)
             ' Fahnen einfügen
             If Beschriftung = True Then
                 ' Callouts are drawn only when Beschriftung is set. The first three are tagged

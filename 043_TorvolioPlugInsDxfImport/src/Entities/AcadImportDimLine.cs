@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
       props = new LineProperties();
       textData = new TextData();
       textData.HAlign = HAlignment.Center;
-      textData.VAlign = VAlignment.Center;
+      textData.VAlign = VAlignment.Middle;
       props.LineColor = color;
       textData.Color = color;
       worldHeight = 0.1;

@@ -453,7 +453,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 				mPoint.x -= mWorldWidth;
 			}
 
-			if (mTextData.VAlign == VAlignment.Center)
+			if (mTextData.VAlign == VAlignment.VCenter)
 			{
 				mPoint.y += 0.5 * mWorldHeight;
 			}
@@ -492,15 +492,15 @@ namespace Torvolio.PlugIns.DxfImport.Entities
 					break;
 				case TeighaX.AcAttachmentPoint.acAttachmentPointMiddleCenter:
 					mTextData.HAlign = HAlignment.Center;
-					mTextData.VAlign = VAlignment.Center;
+					mTextData.VAlign = VAlignment.VCenter;
 					break;
 				case TeighaX.AcAttachmentPoint.acAttachmentPointMiddleLeft:
 					mTextData.HAlign = HAlignment.Left;
-					mTextData.VAlign = VAlignment.Center;
+					mTextData.VAlign = VAlignment.VCenter;
 					break;
 				case TeighaX.AcAttachmentPoint.acAttachmentPointMiddleRight:
 					mTextData.HAlign = HAlignment.Right;
-					mTextData.VAlign = VAlignment.Center;
+					mTextData.VAlign = VAlignment.VCenter;
 					break;
 				case TeighaX.AcAttachmentPoint.acAttachmentPointTopCenter:
 					mTextData.HAlign = HAlignment.Center;

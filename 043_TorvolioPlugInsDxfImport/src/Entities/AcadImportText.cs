@@ -282,7 +282,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             {
                 this.pointField.x -= this.worldWidthField;
             }
-            if (this.dataField.VAlign == VAlignment.Center)
+            if (this.dataField.VAlign == VAlignment.Middle)
             {
                 this.pointField.y += 0.5 * this.worldHeightField;
             }
@@ -312,7 +312,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             {
                 case AcAlignment.acAlignmentAligned:
                     this.dataField.HAlign = HAlignment.Center;
-                    this.dataField.VAlign = VAlignment.Center;
+                    this.dataField.VAlign = VAlignment.Middle;
                     break;
                 case AcAlignment.acAlignmentBottomCenter:
                     this.dataField.HAlign = HAlignment.Center;
@@ -332,7 +332,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                     break;
                 case AcAlignment.acAlignmentFit:
                     this.dataField.HAlign = HAlignment.Center;
-                    this.dataField.VAlign = VAlignment.Center;
+                    this.dataField.VAlign = VAlignment.Middle;
                     break;
                 case AcAlignment.acAlignmentLeft:
                     result = insertPoint;
@@ -345,15 +345,15 @@ namespace Torvolio.PlugIns.DxfImport.Entities
                     break;
                 case AcAlignment.acAlignmentMiddleCenter:
                     this.dataField.HAlign = HAlignment.Center;
-                    this.dataField.VAlign = VAlignment.Center;
+                    this.dataField.VAlign = VAlignment.Middle;
                     break;
                 case AcAlignment.acAlignmentMiddleLeft:
                     this.dataField.HAlign = HAlignment.Left;
-                    this.dataField.VAlign = VAlignment.Center;
+                    this.dataField.VAlign = VAlignment.Middle;
                     break;
                 case AcAlignment.acAlignmentMiddleRight:
                     this.dataField.HAlign = HAlignment.Right;
-                    this.dataField.VAlign = VAlignment.Center;
+                    this.dataField.VAlign = VAlignment.Middle;
                     break;
                 case AcAlignment.acAlignmentRight:
                     this.dataField.HAlign = HAlignment.Right;

@@ -1236,7 +1236,7 @@ namespace Torvolio.CyCore.Measurement
 					return VAlignment.Bottom;
 				}
 			}
-			return VAlignment.Top;
+			return VAlignment.Default;
 		}
 		#endregion
 

@@ -310,14 +310,15 @@ namespace Torvolio.CyCore.V2D
 			double dx = 0.0;
 			switch (this.hAlign)
 			{
-				case HAlignment.Center: dx = -0.5 * this.worldWidth; break;
-				case HAlignment.Right: dx = -this.worldWidth; break;
+				case HAlignment.Center: case HAlignment.Centre: case HAlignment.HACenter: case HAlignment.Middle: case HAlignment.eCenter:
+				case HAlignment.eHACenter: case HAlignment.enmCenter: case HAlignment.e1_HAlignCenter: dx = -0.5 * this.worldWidth; break;
+				case HAlignment.Right: case HAlignment.Far: dx = -this.worldWidth; break;
 			}
 			double dy = 0.0;
 			switch (this.vAlign)
 			{
 				case VAlignment.Top: dy = -this.worldHeight; break;
-				case VAlignment.Center: dy = -0.5 * this.worldHeight; break;
+				case VAlignment.Center: case VAlignment.Middle: case VAlignment.VCenter: case VAlignment.VACenter: dy = -0.5 * this.worldHeight; break;
 			}
 			return new Vector2(dx, dy);
 		}

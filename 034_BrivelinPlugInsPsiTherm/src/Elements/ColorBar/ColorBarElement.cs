@@ -340,12 +340,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.ColorBar
 				if (alignLeft != 0)
 				{
 					textProps.TextData.HAlign = HAlignment.Left;
-					textProps.TextData.VAlign = VAlignment.Bottom;
+					textProps.TextData.VAlign = VAlignment.Base;
 				}
 				else
 				{
 					textProps.TextData.HAlign = HAlignment.Right;
-					textProps.TextData.VAlign = VAlignment.Bottom;
+					textProps.TextData.VAlign = VAlignment.Base;
 				}
 				textProps.TextData.Scaled = true;
 				double textHeight = props.TextHeight;

@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.Quantities
 			// there too.
 			this.m_AreaFormulaText.WorldHeight = 2.5;
 			this.m_AreaFormulaText.HAlign = HAlignment.Center;
-			this.m_AreaFormulaText.VAlign = VAlignment.Bottom;
+			this.m_AreaFormulaText.VAlign = VAlignment.Baseline;
 			this.m_ShowDissectedVolumes = false;
 			this.m_VolumeDissectionThreshold = 0.001;
 			this.m_VolumeOutputThreshold = 0.00001;
@@ -233,7 +233,7 @@ namespace Torvolio.PlugIns.Quantities
 					this.m_AreaFormulaText = new TextData();
 					this.m_AreaFormulaText.WorldHeight = 2.5;
 					this.m_AreaFormulaText.HAlign = HAlignment.Center;
-					this.m_AreaFormulaText.VAlign = VAlignment.Bottom;
+					this.m_AreaFormulaText.VAlign = VAlignment.Baseline;
 				}
 			}
 			if (base.DataVersion >= 2)

@@ -2751,7 +2751,7 @@ namespace Torvolio.CaltaRa.Elements
       if (guiPoints)
       {
         V2DText = new Torvolio.CyCore.V2D.V2DText(newTextPos, valueString, font, textHeight, textWidth, guiPoints, oAngle, Color.Red, 1,
-            HAlignment.Center, VAlignment.Center, V2DObjectBehaviorFlags.LayerChangable, DrawingPriority);
+            HAlignment.Middle, VAlignment.Middle, V2DObjectBehaviorFlags.LayerChangable, DrawingPriority);
         V2DText.HideSelectedRectangle = true;
         // The text is tagged with the first 2D view when one exists. With no view it stays
         // untagged.
@@ -2762,7 +2762,7 @@ namespace Torvolio.CaltaRa.Elements
       else
       {
         V2DText = new Torvolio.CyCore.V2D.V2DText(newTextPos, valueString, font, textHeight, textWidth, guiPoints, oAngle, Color.Red, 1,
-            HAlignment.Center, VAlignment.Center, V2DObjectBehaviorFlags.LayerChangable, DrawingPriority);
+            HAlignment.Middle, VAlignment.Middle, V2DObjectBehaviorFlags.LayerChangable, DrawingPriority);
         if (viewMap.ViewMan2D.Count > 0)
           V2DText.Tag = viewMap.ViewMan2D[0].View;
         V2DText.HideSelectedRectangle = true;

@@ -813,7 +813,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public HAlignment GetAutoHAlign(int childTextIndex)
         {
-            return HAlignment.Center;
+            return HAlignment.HACenter;
         }
 
         public VAlignment GetAutoVAlign(int childTextIndex)
@@ -832,9 +832,9 @@ namespace Torvolio.CaltaRa.Elements
             // have their text bottom-aligned.
             if (angle > 0.0 || Util.NearEqual(angle, 0.0))
             {
-                return VAlignment.Center;
+                return VAlignment.VACenter;
             }
-            return VAlignment.Bottom;
+            return VAlignment.VABottom;
         }
 
         public IGeo3D GetSnapGeo(ViewMan viewMan = null)

@@ -41,7 +41,20 @@ namespace Torvolio.CyGUI.Drawing
 	{
 		Left,
 		Center,
-		Right
+		Right,
+		// named by the first commit's stair, element labels and C1 assistant forms; each has its own value
+		Centre,
+		Far,
+		// the C1 assistant's haCenter binds to this member (Visual Basic names are case-insensitive)
+		HACenter,
+		HLinks,
+		Middle,
+		eCenter,
+		eHACenter,
+		eHALeft,
+		eHAlignment_Left,
+		enmCenter,
+		e1_HAlignCenter
 	}
 
 	public interface IDrawingPropsTarget
@@ -94,6 +107,13 @@ namespace Torvolio.CyGUI.Drawing
 		Top,
 		Center,
 		Bottom,
-		Middle
+		Middle,
+		// named by the first commit's DXF import, stair, quantities and colour bar texts; each has its own value
+		Base,
+		Baseline,
+		Default,
+		VCenter,
+		VACenter,
+		VABottom
 	}
 }
