@@ -235,7 +235,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 LineStyle.Solid, 1, boundaryColor);
 
             HatchFillProperties polyFillProps = new HatchFillProperties(
-                FillStyle.Hatch, boundaryColor);
+                FillStyle.HS_FDIAGONAL, boundaryColor);
 
             // The dashed, hatched outline is the wind zone rectangle taken straight from the local
             // system points.
@@ -250,7 +250,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 LineStyle.Solid, 1, boundaryColor);
 
             polyFillProps = new HatchFillProperties(
-                FillStyle.Hatch, boundaryColor);
+                FillStyle.HS_FDIAGONAL, boundaryColor);
 
             polyProps.LineColor = boundaryColor;
             polyProps.PenStyle = PenStyle.Solid;

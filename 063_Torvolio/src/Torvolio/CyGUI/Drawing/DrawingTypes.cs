@@ -35,6 +35,9 @@ namespace Torvolio.CyGUI.Drawing
 		HatchFill,
 		HorzFill,
 		VertFill,
+		// named by the first commit's roof wind zone preview and grid array properties; each has its own value
+		HS_FDIAGONAL,
+		kNone,
 	}
 
 	public enum HAlignment

@@ -169,7 +169,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
     /// <summary>
     /// fill properties for closed profile
     /// </summary>
-    private readonly Torvolio.CyGUI.Drawing.FillProperties _fillProps = new Torvolio.CyGUI.Drawing.FillProperties(Torvolio.CyGUI.Drawing.FillStyle.Empty, System.Drawing.Color.Transparent);
+    private readonly Torvolio.CyGUI.Drawing.FillProperties _fillProps = new Torvolio.CyGUI.Drawing.FillProperties(Torvolio.CyGUI.Drawing.FillStyle.kNone, System.Drawing.Color.Transparent);
     /// <summary>
     /// Linien properties for closed profile
     /// </summary>
