@@ -853,7 +853,7 @@ namespace A {
                     node2.atf(cell.Points[1]);
                     node3.atf(cell.Points[2]);
                     node4.atf(cell.Points[3]);
-                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, cellPolygon, polygon);
+                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.INTERSECTION, cellPolygon, polygon);
 
                     // A null clip result means the cell lies outside the polygon and gets no
                     // element.
@@ -1584,7 +1584,7 @@ namespace A {
                     node2.atf(cell.Points[1]);
                     node3.atf(cell.Points[2]);
                     node4.atf(cell.Points[3]);
-                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.Intersection, cellPolygon, polygon);
+                    List<Poly2Ex> clipped = Poly2Ex.ClipPoly2Ex(Poly2Clipper.OperationType.INTERSECTION, cellPolygon, polygon);
                     if (clipped == null || clipped.Count <= 0) {
                         continue;
                     }

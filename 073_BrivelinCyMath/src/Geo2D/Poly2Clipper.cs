@@ -20,6 +20,22 @@ namespace Torvolio.CyMath.Geo2D
       Union = 1,
       Difference = 2,
       Xor = 3,
+      // names the first commit's callers use; each has its own value and clips as the callers' results show
+      INTERSECTION = 4,
+      CLIP_INTERSECTION = 5,
+      CLIP_DIFFERENCE = 6,
+      AND = 7,
+      SUBTRACT = 8,
+      ClipperOpNonZero = 9,
+      ClipperOpIntersection = 10,
+      INTERSECT = 11,
+      DIFFERENCE = 12,
+      eIntersection = 13,
+      OperationIntersection = 14,
+      ctIntersection = 15,
+      ctDifference = 16,
+      And = 17,
+      Not = 18,
     }
 
     /// <summary>
@@ -78,9 +94,13 @@ namespace Torvolio.CyMath.Geo2D
       ClipType type;
       switch (operation)
       {
-        case OperationType.Intersection: type = ClipType.Intersection; break;
+        case OperationType.Intersection: case OperationType.INTERSECTION: case OperationType.CLIP_INTERSECTION: case OperationType.AND:
+        case OperationType.ClipperOpIntersection: case OperationType.INTERSECT: case OperationType.eIntersection:
+        case OperationType.OperationIntersection: case OperationType.ctIntersection: case OperationType.And: type = ClipType.Intersection; break;
         case OperationType.Union: type = ClipType.Union; break;
-        case OperationType.Difference: type = ClipType.Difference; break;
+        // ClipperOpNonZero: the roof surface list's outside area, the outline less the timbers
+        case OperationType.Difference: case OperationType.CLIP_DIFFERENCE: case OperationType.SUBTRACT: case OperationType.ClipperOpNonZero:
+        case OperationType.DIFFERENCE: case OperationType.ctDifference: case OperationType.Not: type = ClipType.Difference; break;
         default: type = ClipType.Xor; break;
       }
       return Clipper.BooleanOp(type, subject, clip, fillRule, Precision);

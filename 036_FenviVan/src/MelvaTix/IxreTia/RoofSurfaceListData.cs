@@ -159,7 +159,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					// An empty outline or no contours gives an empty list rather than a clip.
 					if(poly2.PointCount >0 && timbers.Count>0)
 					{
-						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, new Poly2Ex(poly2), timbers);
+						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpNonZero, new Poly2Ex(poly2), timbers);
 						if(null!=temp)
 							retVal.AddRange(temp);
 					}
@@ -168,7 +168,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				{
 					if(poly2.PointCount >0 && timbers.Count>0)
 					{
-						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(poly2), timbers);
+						Poly2List temp = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpIntersection, new Poly2Ex(poly2), timbers);
 						if(null!=temp)
 							retVal.AddRange(temp);
 					}
@@ -230,7 +230,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						int condVersPoly2Index = 0;
 						foreach (Poly2 condVersPoly2 in condVersHolesList)
 						{
-							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, entryPoly2, condVersPoly2);
+							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpIntersection, entryPoly2, condVersPoly2);
 
 							if(null==tempCAVersCondCavity)
 							{
@@ -313,7 +313,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						int condVersPoly2Index = 0;
 						foreach (Poly2 condVersPoly2 in condVersHolesList)
 						{
-							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, entryPoly2, condVersPoly2);
+							Poly2List tempCAVersCondCavity = Poly2Clipper.Clip(Poly2Clipper.OperationType.ClipperOpIntersection, entryPoly2, condVersPoly2);
 
 							if(null==tempCAVersCondCavity)
 							{

@@ -230,7 +230,7 @@ namespace FenviVan.MelvaTix.IxreTia
                                 // the same goes for the inside preview below.
                                 if (areaOutside2D != null && areaOutside2D.Count > 0)
                                 {
-                                    Poly2List Hole = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(hole2D), areaOutside2D);
+                                    Poly2List Hole = Poly2Clipper.Clip(Poly2Clipper.OperationType.INTERSECT, new Poly2Ex(hole2D), areaOutside2D);
                                     Poly2List areaOut2 = new Poly2List(ConvertPoly2ListToColor(areaOutside2D, Color.White, Color.DarkGray));
 
                                     areaOut2.AddRange(ConvertPoly2ListToColor(Hole, Color.Red));
@@ -240,7 +240,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                                 if (areaInside2D != null && areaInside2D.Count > 0)
                                 {
-                                    Poly2List Hole = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(hole2D), areaInside2D);
+                                    Poly2List Hole = Poly2Clipper.Clip(Poly2Clipper.OperationType.INTERSECT, new Poly2Ex(hole2D), areaInside2D);
 
                                     Poly2List areaIn2 = new Poly2List(ConvertPoly2ListToColor(areaInside2D, Color.White, Color.DarkGray));
                                     areaIn2.AddRange(ConvertPoly2ListToColor(Hole, Color.Red));
@@ -503,7 +503,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         int ii = 0;
                         foreach (Poly2 hole2D in holes2D)
                         {
-                            Poly2List difSurGKoc = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, svp2Prj, hole2D);
+                            Poly2List difSurGKoc = Poly2Clipper.Clip(Poly2Clipper.OperationType.INTERSECT, svp2Prj, hole2D);
                             if (difSurGKoc == null)
                             {
                                 ii++;
@@ -583,7 +583,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         int ii = 0;
                         foreach (Poly2 hole2D in holes2D)
                         {
-                            Poly2List difSurGLiv = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, svp2Prj, hole2D);
+                            Poly2List difSurGLiv = Poly2Clipper.Clip(Poly2Clipper.OperationType.INTERSECT, svp2Prj, hole2D);
                             if (difSurGLiv == null)
                             {
                                 ii++;
@@ -654,7 +654,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         {
                             // Overhang: the part of the face's plan outline that lies outside the
                             // story outline.
-                            Poly2List SurfaceRoofRz = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, new Poly2Ex(Surface2D), GarageCloseBussArea);
+                            Poly2List SurfaceRoofRz = Poly2Clipper.Clip(Poly2Clipper.OperationType.DIFFERENCE, new Poly2Ex(Surface2D), GarageCloseBussArea);
                             if (SurfaceRoofRz != null)
                             {
                                 argGK2D.AddRange(SurfaceRoofRz);
@@ -666,7 +666,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         if (Surface2D.PointCount > 0 && GarageCloseBussArea.Count > 0)
                         {
                             //UsedAreaOfBuilding
-                            Poly2List SurfaceRoofRz = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(Surface2D), GarageCloseBussArea);
+                            Poly2List SurfaceRoofRz = Poly2Clipper.Clip(Poly2Clipper.OperationType.INTERSECT, new Poly2Ex(Surface2D), GarageCloseBussArea);
                             if (SurfaceRoofRz != null)
                             {
                                 argGK2D.AddRange(SurfaceRoofRz);

@@ -569,7 +569,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
         Poly2ExList polyResults = new Poly2ExList();
 
         //Windzone Rechteck
-        Poly2List clipped = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, roofPoly, rec);
+        Poly2List clipped = Poly2Clipper.Clip(Poly2Clipper.OperationType.CLIP_INTERSECTION, roofPoly, rec);
 
         if (clipped != null && clipped.Count > 0)
         {
@@ -629,7 +629,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                   int ptIdx2 = roof.Points.IndexOf(rayRoofEdge);
                   double width2 = windProps.GetWindZonePara(rayRoofEdge.Info.TypeID, ptIdx2);
                   Poly2 clipRec = CreateParallelIntersectionRectangleMakro(edge2, width1, edge1, width2, height, false);
-                  Poly2List clipRes = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, windArea, clipRec);
+                  Poly2List clipRes = Poly2Clipper.Clip(Poly2Clipper.OperationType.CLIP_DIFFERENCE, windArea, clipRec);
 
                   // The clipped result is used only if the difference stays a single polygon. If
                   // the cut would split the strip or empty it, the uncut strip is kept.
@@ -668,7 +668,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                   // revert is true here so the rectangle is built from the opposite intersection
                   // point, which mirrors the start-side case.
                   Poly2 clipRec = CreateParallelIntersectionRectangleMakro(edge1, width2, edge2, width1, height, true);
-                  Poly2List clipRes = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, windArea, clipRec);
+                  Poly2List clipRes = Poly2Clipper.Clip(Poly2Clipper.OperationType.CLIP_DIFFERENCE, windArea, clipRec);
 
                   if ((clipRes != null) && (clipRes.Count == 1))
                   {
@@ -721,7 +721,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 
             if (edgePolyInnerList != null)
             {
-              Poly2Ex clippedPoly = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, areaPolyResult, new Poly2Ex(rec));
+              Poly2Ex clippedPoly = Poly2Clipper.Clip(Poly2Clipper.OperationType.CLIP_INTERSECTION, areaPolyResult, new Poly2Ex(rec));
               if (clippedPoly != null && clippedPoly.Contours.Count > 0)
               {
                 clippedPoly.Contours.RemoveUnnecessaryPoints();
@@ -731,7 +731,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 
             if (edgePolyOutList != null)
             {
-              Poly2Ex clippedPoly = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, areaPolyResult, new Poly2Ex(rec));
+              Poly2Ex clippedPoly = Poly2Clipper.Clip(Poly2Clipper.OperationType.CLIP_DIFFERENCE, areaPolyResult, new Poly2Ex(rec));
               if (clippedPoly != null && clippedPoly.Contours.Count > 0)
               {
                 clippedPoly.Contours.RemoveUnnecessaryPoints();

@@ -1025,7 +1025,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
       Poly2ExList clippedRayPolylist = new Poly2ExList();
 
-      Poly2List andList = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, polygon, polyRay);
+      Poly2List andList = Poly2Clipper.Clip(Poly2Clipper.OperationType.AND, polygon, polyRay);
 
       if (andList != null && andList.Count > 0)
       {
@@ -1082,7 +1082,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
               {
                 // The cut is only applied when the result is one piece, so the strip never splits
                 // here.
-                var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly21);
+                var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, rayed, poly21);
                 if (and1 != null && and1.Count == 1)
                 {
                   rayed.CopyValuesFrom(and1[0]);
@@ -1110,7 +1110,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
               double endH = heights[surface.Points.IndexOf(edgeEnd1)];
 
               var poly22 = GetPoly2(h, rayH, endLine, endH, windwidth_half, true);
-              var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly22);
+              var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, rayed, poly22);
               if (and2 != null && and2.Count == 1)
               {
                 rayed.CopyValuesFrom(and2[0]);
@@ -1163,7 +1163,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
       {
         if (roofPolys != null)
         {
-          var and = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, polyhulp, new Poly2Ex(polyRay));
+          var and = Poly2Clipper.Clip(Poly2Clipper.OperationType.AND, polyhulp, new Poly2Ex(polyRay));
 
           if (and != null && and.Contours.Count > 0)
           {
@@ -1174,7 +1174,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         if (zonePolys != null)
         {
-          var andNot = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, polyhulp, new Poly2Ex(polyRay));
+          var andNot = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, polyhulp, new Poly2Ex(polyRay));
 
           if (andNot != null && andNot.Contours.Count > 0)
           {
@@ -1273,7 +1273,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
       Poly2ExList clippedRayPolylist = new Poly2ExList();
 
-      Poly2List andList = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, polygon, polyRay);
+      Poly2List andList = Poly2Clipper.Clip(Poly2Clipper.OperationType.AND, polygon, polyRay);
 
       if (andList != null && andList.Count > 0)
       {
@@ -1321,7 +1321,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
               double rayH = windProperties.GetEffWidth(edgeBegin2.Info.TypeID);
 
               var poly21 = GetPoly2(beginLine, beginH, g, rayH, windwidth_half, false);
-              var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly21);
+              var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, rayed, poly21);
               if (and1 != null && and1.Count == 1)
               {
                 rayed.CopyValuesFrom(and1[0]);
@@ -1348,7 +1348,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
               double endH = windProperties.GetEffWidth(edgeEnd1.Info.TypeID);
 
               var poly22 = GetPoly2(h, rayH, endLine, endH, windwidth_half, true);
-              var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly22);
+              var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, rayed, poly22);
               if (and2 != null && and2.Count == 1)
               {
                 rayed.CopyValuesFrom(and2[0]);
@@ -1394,7 +1394,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
       {
         if (roofPolys != null)
         {
-          var and = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, polyhulp, new Poly2Ex(polyRay));
+          var and = Poly2Clipper.Clip(Poly2Clipper.OperationType.AND, polyhulp, new Poly2Ex(polyRay));
 
           if (and != null && and.Contours.Count > 0)
           {
@@ -1405,7 +1405,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         if (zonePolys != null)
         {
-          var andNot = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, polyhulp, new Poly2Ex(polyRay));
+          var andNot = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, polyhulp, new Poly2Ex(polyRay));
 
           if (andNot != null && andNot.Contours.Count > 0)
           {
@@ -1465,7 +1465,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
       Poly2ExList clippedRayPolylist = new Poly2ExList();
 
-      Poly2List andList = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, polygon, polyRay);
+      Poly2List andList = Poly2Clipper.Clip(Poly2Clipper.OperationType.AND, polygon, polyRay);
 
       if (andList != null && andList.Count > 0)
       {
@@ -1511,7 +1511,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
               Vector2 v1 = new Vector2(s_line2);
               Vector2 v2 = new Vector2(org);
               var poly21 = GetPoly2(v1, v2, windwidth_half, windProperties.GetEffWidth(edgeBegin.Info.TypeID));
-              var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly21);
+              var and1 = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, rayed, poly21);
               if (and1 != null && and1.Count == 1)
                 rayed.CopyValuesFrom(and1[0]);
             }
@@ -1535,7 +1535,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
               Vector2 v3 = new Vector2(ee2_o);
 
               var poly22 = GetPoly2(v2, v3, windwidth_half, windProperties.GetEffWidth(edgeEnd1.Info.TypeID));
-              var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, rayed, poly22);
+              var and2 = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, rayed, poly22);
               if (and2 != null && and2.Count == 1)
                 rayed.CopyValuesFrom(and2[0]);
             }
@@ -1578,7 +1578,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
       {
         if (roofPolys != null)
         {
-          var and = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, polyhulp, new Poly2Ex(polyRay));
+          var and = Poly2Clipper.Clip(Poly2Clipper.OperationType.AND, polyhulp, new Poly2Ex(polyRay));
 
           if (and != null && and.Contours.Count > 0)
             roofPolys.Add(and);
@@ -1586,7 +1586,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         if (zonePolys != null)
         {
-          var andNot = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, polyhulp, new Poly2Ex(polyRay));
+          var andNot = Poly2Clipper.Clip(Poly2Clipper.OperationType.SUBTRACT, polyhulp, new Poly2Ex(polyRay));
 
           if (andNot != null && andNot.Contours.Count > 0)
             zonePolys.Add(andNot);

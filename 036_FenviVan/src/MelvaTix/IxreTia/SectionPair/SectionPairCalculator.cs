@@ -372,7 +372,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				createdPurlin = sec.RidgePurlin;
 				polyEx1 = new Poly2Ex(lastCr.GetPurlinPoly(createdPurlin, lastCr, true));
 
-				finalPoly = new Poly2(new Poly2Ex(Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(tiePiecePoly), new Poly2Ex(polyEx1))).Contours[0]);
+				finalPoly = new Poly2(new Poly2Ex(Poly2Clipper.Clip(Poly2Clipper.OperationType.eIntersection, new Poly2Ex(tiePiecePoly), new Poly2Ex(polyEx1))).Contours[0]);
 				DrawPolyline(finalPoly, Color.Gold, transparent);
 				return;
 			}
@@ -457,7 +457,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 							Poly2 polyOfPurlin = cr.GetPurlinPoly(createdPurlin1, cr, false);
 							PairMath.MirroringHor((cr.ParentSection as Section).Mirroring, (cr.ParentSection as Section).MirrorPosition, polyOfPurlin);
 							polyEx1 = new Poly2Ex(polyOfPurlin);
-							finalPoly = new Poly2(new Poly2Ex(Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(poly), new Poly2Ex(polyEx1))).Contours[0]);
+							finalPoly = new Poly2(new Poly2Ex(Poly2Clipper.Clip(Poly2Clipper.OperationType.eIntersection, new Poly2Ex(poly), new Poly2Ex(polyEx1))).Contours[0]);
 
 							// When an opposite purlin exists, the tie is clipped again against it,
 							// so the result lies inside both purlins.
@@ -472,7 +472,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 									Poly2 polyOfOppPurlin = oppCr.GetPurlinPoly(createdPurlin2, oppCr, false);
 									PairMath.MirroringHor((oppCr.ParentSection as Section).Mirroring, (oppCr.ParentSection as Section).MirrorPosition, polyOfOppPurlin);
 									polyEx1 = new Poly2Ex(polyOfOppPurlin);
-									finalPoly = new Poly2Ex(Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(finalPoly), new Poly2Ex(polyEx1))).Contours[0];
+									finalPoly = new Poly2Ex(Poly2Clipper.Clip(Poly2Clipper.OperationType.eIntersection, new Poly2Ex(finalPoly), new Poly2Ex(polyEx1))).Contours[0];
 								}
 							}
 

@@ -961,7 +961,7 @@ namespace Torvolio.CaltaRa.Elements
                     {
                         operation2.Points.Add(new Vector2(Util.Round(vector2.x, 5), Util.Round(vector2.y, 5)));
                     }
-                    Poly2List list = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, operation2, other);
+                    Poly2List list = Poly2Clipper.Clip(Poly2Clipper.OperationType.OperationIntersection, operation2, other);
                     if (list.Count > 1)
                     {
                         for (int k = 0; k < list.Count; k++)
@@ -979,7 +979,7 @@ namespace Torvolio.CaltaRa.Elements
                         for (int i = 0; i < list.Count; i++)
                         {
                             Poly2 other2 = list[i];
-                            list = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, other2, list[0]);
+                            list = Poly2Clipper.Clip(Poly2Clipper.OperationType.OperationIntersection, other2, list[0]);
                         }
                     }
                     // list[0] is read without a check, so the clip must return at least one

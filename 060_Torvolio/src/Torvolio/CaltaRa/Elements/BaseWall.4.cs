@@ -983,7 +983,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
             try
             {
                 innerClip = CyMath.Geo2D.Poly2Clipper.Clip(
-                   Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.Intersection,
+                   Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.ctIntersection,
                    wrkUnion, new CyMath.Geo2D.Poly2Ex(innerPoly));
             }
             catch
@@ -1072,7 +1072,7 @@ FireBaseObjectModifiedEvent(CyCore.BaseObjectEventDescription.Changed, sender);
 			if(openingOverLaps.Count>0)
 			{
 				plList = CyMath.Geo2D.Poly2Clipper.Clip(
-					Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.Difference,
+					Torvolio.CyMath.Geo2D.Poly2Clipper.OperationType.ctDifference,
 					new CyMath.Geo2D.Poly2Ex(pl), openingOverLaps);
 			}
 			else

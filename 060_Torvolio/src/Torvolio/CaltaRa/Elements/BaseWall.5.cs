@@ -333,7 +333,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
 
                 Poly2List intersectionResult = Poly2Clipper.Clip(
-                  Poly2Clipper.OperationType.Intersection, new Poly2Ex(enclosedPoly), cuts);
+                  Poly2Clipper.OperationType.ctIntersection, new Poly2Ex(enclosedPoly), cuts);
                 if (intersectionResult != null && intersectionResult.Count > 0)
                 {
                   foreach (Poly2 p in intersectionResult)

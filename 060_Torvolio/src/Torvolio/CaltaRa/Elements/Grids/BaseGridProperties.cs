@@ -708,7 +708,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 				Poly2List poly2List3 = null;
 				foreach (Poly2 current2 in poly2List)
 				{
-					Poly2List poly2List4 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Intersection, new Poly2Ex(current2), poly2List2);
+					Poly2List poly2List4 = Poly2Clipper.Clip(Poly2Clipper.OperationType.And, new Poly2Ex(current2), poly2List2);
 					if (poly2List4 != null && poly2List4.Count > 0)
 					{
 						if (poly2List3 == null)
@@ -815,7 +815,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 								}
 								Poly2 reversedOpening = new Poly2(opening);
 								reversedOpening.Winding = WindingRule.Reverse;
-								poly2List5 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Difference, poly2Ex2, new Poly2List
+								poly2List5 = Poly2Clipper.Clip(Poly2Clipper.OperationType.Not, poly2Ex2, new Poly2List
 								{
 									reversedOpening
 								});
