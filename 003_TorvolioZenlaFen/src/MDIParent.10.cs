@@ -2139,7 +2139,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.Wire;
+                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_WIREFRAME;
                                 // When the mode is chosen from a menu, the menu takes over the
                                 // chosen item's small image. The menu button then shows the active
                                 // mode. The background cases below do the same.
@@ -2160,7 +2160,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.Inklined;
+                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_SHADEDWIREFRAME;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2178,7 +2178,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.FullFeatured;
+                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_FULLFEATURED;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2196,7 +2196,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.GouraudTextured;
+                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_GOURAUD;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2214,7 +2214,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.DisplayMode = DisplayMode.HiddenLine;
+                                viewMap3D.DisplayMode = DisplayMode.DISPLAY_HIDDENLINE;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2283,7 +2283,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.ImageStretch;
+                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_STANDARD;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2301,7 +2301,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.ImageTile;
+                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_TILE;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2319,7 +2319,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.ImageCenter;
+                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_IMAGE;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2337,7 +2337,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.ImageEnvMap;
+                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_ENVIRONMENT;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2355,7 +2355,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.SingleColor;
+                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_COLOR;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;
@@ -2373,7 +2373,7 @@ namespace Torvolio.ZenlaFen
                         {
                             if (buttons == MouseButtons.Left)
                             {
-                                viewMap3D.BackgroundMode = BackgroundMode.GradientColors;
+                                viewMap3D.BackgroundMode = BackgroundMode.BACKGROUND_GRADIENT;
                                 if (toolbase.OwnerIsMenu && toolbase.OwningMenu != null)
                                     toolbase.OwningMenu!.SharedProps.AppearancesSmall.Appearance.Image =
                                         toolbase.SharedProps.AppearancesSmall.Appearance.Image;

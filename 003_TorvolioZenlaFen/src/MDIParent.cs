@@ -93,7 +93,7 @@ namespace Torvolio.ZenlaFen
                   }
                   else
                      // Inclined
-                     if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.Inklined)
+                     if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.Inclined)
                      {
                         // Tool keys are matched literally against the keys defined on the toolbar,
                         // so a key renamed there must be renamed here as well.
@@ -117,7 +117,7 @@ namespace Torvolio.ZenlaFen
                         }
                         else
                            //Texture
-                           if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.GouraudTextured)
+                           if (_activeViewMap.DisplayMode == Torvolio.CyVisu.Public.DisplayMode.TextureMapping)
                            {
                               V_tool = V_displayMenu.Tools["DispGTex"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                               if (V_tool != null)
@@ -161,7 +161,7 @@ namespace Torvolio.ZenlaFen
                if (V_displayMenu != null)
                {
                   // Background color
-                  if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.SingleColor)
+                  if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.Color)
                   {
                      V_tool = V_displayMenu.Tools["BackColor"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                      if (V_tool != null)
@@ -172,7 +172,7 @@ namespace Torvolio.ZenlaFen
                   }
                   else
                      // Background gradient
-                     if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.GradientColors)
+                     if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.Gradient)
                      {
                         V_tool = V_displayMenu.Tools["BackGradient"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                         if (V_tool != null)
@@ -183,7 +183,7 @@ namespace Torvolio.ZenlaFen
                      }
                      else
                         // Back pic upper corner
-                        if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageStretch)
+                        if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapUC)
                         {
                            V_tool = V_displayMenu.Tools["BackPic"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                            if (V_tool != null)
@@ -194,7 +194,7 @@ namespace Torvolio.ZenlaFen
                         }
                         else
                            // Background pic tile
-                           if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageTile)
+                           if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapTile)
                            {
                               V_tool = V_displayMenu.Tools["BackPicTile"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                               if (V_tool != null)
@@ -205,7 +205,7 @@ namespace Torvolio.ZenlaFen
                            }
                            else
                               // Background pic center
-                              if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageCenter)
+                              if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapCenter)
                               {
                                  V_tool = V_displayMenu.Tools["BackPicCenter"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                                  if (V_tool != null)
@@ -216,7 +216,7 @@ namespace Torvolio.ZenlaFen
                               }
                               else
                                  // Background pic environment
-                                 if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.ImageEnvMap)
+                                 if (_activeViewMap.BackgroundMode == Torvolio.CyVisu.Public.BackgroundMode.BitmapEnvironment)
                                  {
                                     V_tool = V_displayMenu.Tools["BackPicEnvironment"] as Infragistics.Win.UltraWinToolbars.StateButtonTool;
                                     if (V_tool != null)

@@ -577,11 +577,11 @@ namespace Torvolio.CyCatalog
 	        this.m_Preview.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(236)))), ((int)(((byte)(233)))), ((int)(((byte)(216)))));
 	        this.m_Preview.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
 	        this.m_Preview.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-	        this.m_Preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
+	        this.m_Preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.VerticalColor;
 	        this.m_Preview.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
 	        this.m_Preview.BackpicURL = "";
 	        this.m_Preview.CurrentObject = null;
-	        this.m_Preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+	        this.m_Preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.ShadedWired;
 	        resources.ApplyResources(this.m_Preview, "previewControl");
 	        this.m_Preview.DrawSnapGhost = true;
 	        this.m_Preview.FixedLineColor = System.Drawing.Color.Black;
@@ -599,7 +599,7 @@ namespace Torvolio.CyCatalog
 	        this.m_Preview.Ortho = false;
 	        this.m_Preview.PhiPsiLocked = false;
 	        this.m_Preview.PickRadius = 7.5;
-	        this.m_Preview.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
+	        this.m_Preview.RayAntialias = Torvolio.Preview.AntialiasMode.Mode2X;
 	        this.m_Preview.ShowFaceNormals = false;
 	        this.m_Preview.ShowVertexNormals = false;
 	        this.m_Preview.SnapEditing = false;
@@ -610,7 +610,7 @@ namespace Torvolio.CyCatalog
 	        this.m_Preview.SnapPointsVisible = false;
 	        this.m_Preview.SnapPointTransparency = 0.25;
 	        this.m_Preview.SnapRadius = 0.3;
-	        this.m_Preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
+	        this.m_Preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
 	        this.m_Preview.TextureBasePath = "";
 	        this.m_Preview.UIEnabled = true;
 	        this.m_Preview.ViewLocked = false;

@@ -505,11 +505,11 @@ namespace Torvolio.CyCatalog
 			this.previewControl.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(236)))), ((int)(((byte)(233)))), ((int)(((byte)(216)))));
 			this.previewControl.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
 			this.previewControl.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-			this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
+			this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Simple;
 			this.previewControl.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
 			this.previewControl.BackpicURL = "";
 			this.previewControl.CurrentObject = null;
-			this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+			this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.SmoothShaded;
 			resources.ApplyResources(this.previewControl, "previewControl");
 			this.previewControl.DrawSnapGhost = true;
 			this.previewControl.FixedLineColor = System.Drawing.Color.Black;
@@ -527,7 +527,7 @@ namespace Torvolio.CyCatalog
 			this.previewControl.Ortho = false;
 			this.previewControl.PhiPsiLocked = false;
 			this.previewControl.PickRadius = 7.5;
-			this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
+			this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Medium;
 			this.previewControl.ShowFaceNormals = false;
 			this.previewControl.ShowVertexNormals = false;
 			this.previewControl.SnapEditing = false;
@@ -538,7 +538,7 @@ namespace Torvolio.CyCatalog
 			this.previewControl.SnapPointsVisible = false;
 			this.previewControl.SnapPointTransparency = 0.25D;
 			this.previewControl.SnapRadius = 0.3D;
-			this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
+			this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
 			this.previewControl.TextureBasePath = "";
 			this.previewControl.UIEnabled = true;
 			this.previewControl.ViewLocked = false;

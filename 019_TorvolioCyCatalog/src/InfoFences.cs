@@ -616,7 +616,7 @@ namespace Torvolio.CyCatalog
          this.prvControl.BackgroundTopColor = System.Drawing.Color.FromArgb(0, 0, 102, 0);
          this.prvControl.BackpicURL = "";
          this.prvControl.CurrentObject = null;
-         this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+         this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Textured;
          resources.ApplyResources(this.prvControl, "prvControl");
          this.prvControl.DrawSnapGhost = true;
          this.prvControl.FixedLineColor = System.Drawing.Color.Black;
@@ -634,7 +634,7 @@ namespace Torvolio.CyCatalog
          this.prvControl.Ortho = false;
          this.prvControl.PhiPsiLocked = false;
          this.prvControl.PickRadius = 7.5D;
-         this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
+         this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Normal;
          this.prvControl.ShowFaceNormals = false;
          this.prvControl.ShowVertexNormals = false;
          this.prvControl.SnapEditing = false;
@@ -645,7 +645,7 @@ namespace Torvolio.CyCatalog
          this.prvControl.SnapPointsVisible = false;
          this.prvControl.SnapPointTransparency = 0.25D;
          this.prvControl.SnapRadius = 0.3D;
-         this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
+         this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
          this.prvControl.TextureBasePath = "";
          this.prvControl.UIEnabled = true;
          this.prvControl.ViewLocked = false;

@@ -553,11 +553,11 @@ namespace Torvolio.CyCatalog
       this._preview.BackgroundColor = System.Drawing.Color.FromArgb(255, 255, 255);
       this._preview.BackgroundHighColor = System.Drawing.Color.FromArgb(127, 127, 255, 0);
       this._preview.BackgroundLowColor = System.Drawing.Color.FromArgb(0, 102, 0, 0);
-      this._preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
+      this._preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
       this._preview.BackgroundTopColor = System.Drawing.Color.FromArgb(0, 0, 102, 0);
       this._preview.BackpicURL = "";
       this._preview.CurrentObject = null;
-      this._preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+      this._preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Textured;
       resources.ApplyResources(this._preview, "prvControl");
       this._preview.DrawSnapGhost = true;
       this._preview.FixedLineColor = System.Drawing.Color.Black;
@@ -575,7 +575,7 @@ namespace Torvolio.CyCatalog
       this._preview.Ortho = false;
       this._preview.PhiPsiLocked = false;
       this._preview.PickRadius = 7.5D;
-      this._preview.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
+      this._preview.RayAntialias = Torvolio.Preview.AntialiasMode.Normal;
       this._preview.ShowFaceNormals = false;
       this._preview.ShowVertexNormals = false;
       this._preview.SnapEditing = false;
@@ -586,7 +586,7 @@ namespace Torvolio.CyCatalog
       this._preview.SnapPointsVisible = false;
       this._preview.SnapPointTransparency = 0.25D;
       this._preview.SnapRadius = 0.3D;
-      this._preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
+      this._preview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.All;
       this._preview.TextureBasePath = "";
       this._preview.UIEnabled = true;
       this._preview.ViewLocked = false;

@@ -644,11 +644,11 @@ namespace Torvolio.CyCatalog
             this.prvControl.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.prvControl.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))), ((int)(((byte)(0)))));
             this.prvControl.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
-            this.prvControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
+            this.prvControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.HighQuality;
             this.prvControl.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
             this.prvControl.BackpicURL = "";
             this.prvControl.CurrentObject = null;
-            this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+            this.prvControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Shaded;
             this.prvControl.DrawSnapGhost = true;
             this.prvControl.FixedLineColor = System.Drawing.Color.Black;
             this.prvControl.FixedLines = false;
@@ -665,7 +665,7 @@ namespace Torvolio.CyCatalog
             this.prvControl.Ortho = false;
             this.prvControl.PhiPsiLocked = false;
             this.prvControl.PickRadius = 7.5D;
-            this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
+            this.prvControl.RayAntialias = Torvolio.Preview.AntialiasMode.Default;
             this.prvControl.ShowFaceNormals = false;
             this.prvControl.ShowVertexNormals = false;
             this.prvControl.SnapEditing = false;
@@ -676,7 +676,7 @@ namespace Torvolio.CyCatalog
             this.prvControl.SnapPointsVisible = false;
             this.prvControl.SnapPointTransparency = 0.25D;
             this.prvControl.SnapRadius = 0.3D;
-            this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints;
+            this.prvControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.Vertex;
             this.prvControl.TextureBasePath = "";
             this.prvControl.UIEnabled = true;
             this.prvControl.ViewLocked = false;

@@ -395,11 +395,11 @@ namespace Torvolio.CyCatalog
             this.previewControl.BackgroundColor = System.Drawing.Color.FromArgb(236, 233, 216, 255);
             this.previewControl.BackgroundHighColor = System.Drawing.Color.FromArgb(127, 127, 255, 0);
             this.previewControl.BackgroundLowColor = System.Drawing.Color.FromArgb(0, 102, 0, 0);
-            this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.GradientColors;
+            this.previewControl.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
             this.previewControl.BackgroundTopColor = System.Drawing.Color.FromArgb(0, 0, 102, 0);
             this.previewControl.BackpicURL = "";
             this.previewControl.CurrentObject = null;
-            this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+            this.previewControl.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Shaded;
             componentResourceManager.ApplyResources(this.previewControl, "previewControl");
             this.previewControl.DrawSnapGhost = true;
             this.previewControl.FixedLineColor = System.Drawing.Color.Black;
@@ -416,7 +416,7 @@ namespace Torvolio.CyCatalog
             this.previewControl.Ortho = false;
             this.previewControl.PhiPsiLocked = false;
             this.previewControl.PickRadius = 7.5;
-            this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
+            this.previewControl.RayAntialias = Torvolio.Preview.AntialiasMode.Standard;
             this.previewControl.ShowFaceNormals = false;
             this.previewControl.ShowVertexNormals = false;
             this.previewControl.SnapEditing = false;
@@ -427,7 +427,7 @@ namespace Torvolio.CyCatalog
             this.previewControl.SnapPointsVisible = false;
             this.previewControl.SnapPointTransparency = 0.25;
             this.previewControl.SnapRadius = 0.3;
-            this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnEdges | Torvolio.CyVisu.Public.SnapFlags.SnapOnEdges;
+            this.previewControl.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapPointsChecked | Torvolio.CyVisu.Public.SnapFlags.SnapPoints | Torvolio.CyVisu.Public.SnapFlags.SnapEdgeChecked | Torvolio.CyVisu.Public.SnapFlags.SnapEdge;
             this.previewControl.TextureBasePath = "";
             this.previewControl.UIEnabled = true;
             this.previewControl.Zoom = 100.0;

@@ -1297,7 +1297,7 @@ namespace Torvolio.CyCore
 
 				// A hit only in a plane is recorded as a line snap. A hit in a plane and on a line
 				// is recorded as an intersection. Any other flag stays a point snap.
-				if (snapResult.SnappedOn == SnapFlags.SnapOnFaces)
+				if (snapResult.SnappedOn == SnapFlags.PointInPlane)
 				{
 					rec.SnapLineWC = snapResult.LineHit;
 					rec.SnapLine = new Line2(worldView.WCtoDC(snapResult.LineHit.p1),
@@ -1305,7 +1305,7 @@ namespace Torvolio.CyCore
 
 					rec.Type = SnapData.SnapType.Line;
 				}
-				else if (snapResult.SnappedOn == (SnapFlags.SnapOnFaces|SnapFlags.SnapOnLines))
+				else if (snapResult.SnappedOn == (SnapFlags.PointInPlane|SnapFlags.PointOnLine))
 				{
 					rec.SnapLineWC = snapResult.LineHit;
 					rec.SnapLine = new Line2(worldView.WCtoDC(snapResult.LineHit.p1),
@@ -1368,7 +1368,7 @@ namespace Torvolio.CyCore
 			Vector3 hitPosition = new Vector3();
 
 			// note +0.5 conversion, because of ambiguity
-			if (worldView.PickObject(point.X + 0.5, point.Y + 0.5, world, camera, ref hitNode, hitPosition, SnapFlags.SnapOnAll, (double)Application.Settings.Selection.SelectionRadius) && hitNode != null)
+			if (worldView.PickObject(point.X + 0.5, point.Y + 0.5, world, camera, ref hitNode, hitPosition, SnapFlags.All, (double)Application.Settings.Selection.SelectionRadius) && hitNode != null)
 			{
 				texTrans = hitNode.TextureTransform;
 				return hitNode.Material;
@@ -1927,7 +1927,7 @@ namespace Torvolio.CyCore
                 // Picks repeatedly along the same view ray to collect every object behind the
                 // cursor, not only the nearest. Each pass restarts the ray just past the previous
                 // hit. The loop ends when nothing more is hit, or after 100 passes.
-                while(worldView.PickObject(pCursor, viewRay, igNode, world, camera, ref hitNode, hitPosition, SnapFlags.SnapOnAll, 5.0))
+                while(worldView.PickObject(pCursor, viewRay, igNode, world, camera, ref hitNode, hitPosition, SnapFlags.All, 5.0))
 				{
                     safety++;
                     // A hard cap on the number of passes. It keeps a renderer that keeps reporting
@@ -2028,11 +2028,11 @@ namespace Torvolio.CyCore
 			DisplayMode dm = worldView.DisplayMode;
 			switch ((sender as MenuItem).Index)
 			{
-				case 0:	dm = DisplayMode.Flat;	break;
-				case 1:	dm = DisplayMode.Wire;		break;
-				case 2:	dm = DisplayMode.FlatTextured;	break;
-				case 3:	dm = DisplayMode.Wire; break;
-				case 4:	dm = DisplayMode.GouraudTextured;	break;
+				case 0:	dm = DisplayMode.QuickFill;	break;
+				case 1:	dm = DisplayMode.Lines;		break;
+				case 2:	dm = DisplayMode.Filled;	break;
+				case 3:	dm = DisplayMode.Transparent; break;
+				case 4:	dm = DisplayMode.Shaded;	break;
 				// The display mode is left unchanged. Unlike IsOrtho, this toggle does not reframe
 				// the view.
 				case 6:	camera.Ortho = !camera.Ortho;
@@ -2074,7 +2074,7 @@ namespace Torvolio.CyCore
 						worldView.BackgroundImage = tex;
 					// The mode is set even when the texture failed to load, in which case the
 					// previous background image is used.
-					worldView.BackgroundMode = BackgroundMode.ImageStretch;
+					worldView.BackgroundMode = BackgroundMode.Backpic;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}
@@ -2090,7 +2090,7 @@ namespace Torvolio.CyCore
 					ITexture tex = SceneManager.LoadTexture(backpicURL, FileTypeCategoryType.Images);
 					if (tex != null)
 						worldView.BackgroundImage = tex;
-					worldView.BackgroundMode = BackgroundMode.ImageEnvMap;
+					worldView.BackgroundMode = BackgroundMode.Skydome;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}
@@ -2106,7 +2106,7 @@ namespace Torvolio.CyCore
 					ITexture tex = SceneManager.LoadTexture(backpicURL, FileTypeCategoryType.Images);
 					if (tex != null)
 						worldView.BackgroundImage = tex;
-					worldView.BackgroundMode = BackgroundMode.ImageCenter;
+					worldView.BackgroundMode = BackgroundMode.Horizontal;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}
@@ -2122,7 +2122,7 @@ namespace Torvolio.CyCore
 					ITexture tex = SceneManager.LoadTexture(backpicURL, FileTypeCategoryType.Images);
 					if (tex != null)
 						worldView.BackgroundImage = tex;
-					worldView.BackgroundMode = BackgroundMode.ImageTile;
+					worldView.BackgroundMode = BackgroundMode.Chess;
 					viewForm.Cursor = oldCursor;
 					viewForm.Invalidate();
 				}

@@ -701,12 +701,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.previewFittings.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.previewFittings.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.previewFittings.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.previewFittings.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.SingleColor;
+            this.previewFittings.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
             this.previewFittings.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.previewFittings.BackpicURL = "";
             this.previewFittings.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
             this.previewFittings.CurrentObject = null;
-            this.previewFittings.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+            this.previewFittings.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Smooth;
             this.previewFittings.DrawSnapGhost = true;
             this.previewFittings.FixedLineColor = System.Drawing.Color.Black;
             this.previewFittings.FixedLines = false;
@@ -735,8 +735,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.previewFittings.SnapPointsVisible = false;
             this.previewFittings.SnapPointTransparency = 0.25D;
             this.previewFittings.SnapRadius = 0.3D;
-            this.previewFittings.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnLines) 
-            | Torvolio.CyVisu.Public.SnapFlags.SnapOnFaces)));
+            this.previewFittings.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapToPoint | Torvolio.CyVisu.Public.SnapFlags.SnapToLine) 
+            | Torvolio.CyVisu.Public.SnapFlags.SnapToFace)));
             this.previewFittings.TextureBasePath = "";
             this.previewFittings.UIEnabled = true;
             this.previewFittings.ViewLocked = false;
@@ -851,12 +851,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.TorvolioPreview2.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.TorvolioPreview2.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.TorvolioPreview2.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.TorvolioPreview2.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.SingleColor;
+            this.TorvolioPreview2.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
             this.TorvolioPreview2.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.TorvolioPreview2.BackpicURL = "";
             this.TorvolioPreview2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
             this.TorvolioPreview2.CurrentObject = null;
-            this.TorvolioPreview2.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+            this.TorvolioPreview2.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Smooth;
             this.TorvolioPreview2.DrawSnapGhost = true;
             this.TorvolioPreview2.FixedLineColor = System.Drawing.Color.Black;
             this.TorvolioPreview2.FixedLines = false;
@@ -885,8 +885,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.TorvolioPreview2.SnapPointsVisible = false;
             this.TorvolioPreview2.SnapPointTransparency = 0.25D;
             this.TorvolioPreview2.SnapRadius = 0.3D;
-            this.TorvolioPreview2.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnLines) 
-            | Torvolio.CyVisu.Public.SnapFlags.SnapOnFaces)));
+            this.TorvolioPreview2.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapToPoint | Torvolio.CyVisu.Public.SnapFlags.SnapToLine) 
+            | Torvolio.CyVisu.Public.SnapFlags.SnapToFace)));
             this.TorvolioPreview2.TextureBasePath = "";
             this.TorvolioPreview2.UIEnabled = true;
             this.TorvolioPreview2.ViewLocked = false;
@@ -934,12 +934,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.preview.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))), ((int)(((byte)(255)))));
             this.preview.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.preview.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.SingleColor;
+            this.preview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
             this.preview.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.preview.BackpicURL = "";
             this.preview.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
             this.preview.CurrentObject = null;
-            this.preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+            this.preview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.Smooth;
             this.preview.DrawSnapGhost = true;
             this.preview.FixedLineColor = System.Drawing.Color.Black;
             this.preview.FixedLines = false;
@@ -968,8 +968,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             this.preview.SnapPointsVisible = false;
             this.preview.SnapPointTransparency = 0.25D;
             this.preview.SnapRadius = 0.3D;
-            this.preview.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapOnPoints | Torvolio.CyVisu.Public.SnapFlags.SnapOnLines) 
-            | Torvolio.CyVisu.Public.SnapFlags.SnapOnFaces)));
+            this.preview.SnapsOn = ((Torvolio.CyVisu.Public.SnapFlags)(((Torvolio.CyVisu.Public.SnapFlags.SnapToPoint | Torvolio.CyVisu.Public.SnapFlags.SnapToLine) 
+            | Torvolio.CyVisu.Public.SnapFlags.SnapToFace)));
             this.preview.TextureBasePath = "";
             this.preview.UIEnabled = true;
             this.preview.ViewLocked = false;

@@ -35,7 +35,7 @@ namespace Torvolio.CySolid.Csg
 		public CsgNodeCone(CsgTreeNode parentNode)
 			: base(parentNode)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
+			textureModeParams = new TextureModeParams(TextureMode.Cylindric);
 			name = ResourceHelper.GetString("strCone");
 			bottomRadius = _DEF_BOTTOM_RADIUS_;
 			topRadius = _DEF_TOP_RADIUS_;
@@ -62,7 +62,7 @@ namespace Torvolio.CySolid.Csg
 		protected CsgNodeCone(SerializationInfo info, StreamingContext context)
 			: base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
+			textureModeParams = new TextureModeParams(TextureMode.Cylindric);
 			
 			bottomRadius = info.GetDouble("bottomRadius");
 			topRadius = info.GetDouble("topRadius");

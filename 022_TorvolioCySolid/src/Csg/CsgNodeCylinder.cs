@@ -41,7 +41,7 @@ namespace Torvolio.CySolid.Csg
 		{
 			// Texture mode is fixed per shape type and is neither serialized nor copied, so every
 			// constructor path must set it itself.
-			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
+			textureModeParams = new TextureModeParams(TextureMode.Cylindrical);
 			name = ResourceHelper.GetString("strCylinder");
 			_radius = _defaultRadius;
 			_height = _defaultHeight;
@@ -74,7 +74,7 @@ namespace Torvolio.CySolid.Csg
 		/// <exclude/>
 		protected CsgNodeCylinder(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Cylinder);
+			textureModeParams = new TextureModeParams(TextureMode.Cylindrical);
 			_radius = info.GetDouble("radius");
 			_height = info.GetDouble("height");
 			_segments = info.GetInt32("segments");

@@ -35,7 +35,7 @@ namespace Torvolio.CySolid.Csg
 		public CsgNodeSphere(CsgTreeNode parentNode)
 			: base(parentNode)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Sphere);
+			textureModeParams = new TextureModeParams(TextureMode.Radial);
 			name = ResourceHelper.GetString("strSphere");
 			radius = _DEF_RADIUS_;
 			verticalSegments = _DEF_VERT_SEG_;
@@ -57,7 +57,7 @@ namespace Torvolio.CySolid.Csg
 			: base(info, context)
 		{
 			// The texture mode is not serialized and is always radial after loading.
-			textureModeParams = new TextureModeParams(TextureMode.Sphere);
+			textureModeParams = new TextureModeParams(TextureMode.Radial);
 			
 			radius = info.GetDouble("radius");
 			verticalSegments = info.GetInt32("verticalSegments");

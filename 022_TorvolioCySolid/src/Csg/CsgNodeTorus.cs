@@ -28,7 +28,7 @@ namespace Torvolio.CySolid.Csg
 		public CsgNodeTorus(CsgTreeNode parentNode)
 			: base(parentNode)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Sphere);
+			textureModeParams = new TextureModeParams(TextureMode.Radial);
 			name = ResourceHelper.GetString("strTorus");
 			torusRadius = _DEF_TORUSRADIUS_;
 			tubeRadius = _DEF_TUBERADIUS_;
@@ -54,7 +54,7 @@ namespace Torvolio.CySolid.Csg
 		protected CsgNodeTorus(SerializationInfo info, StreamingContext context)
 			: base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Sphere);
+			textureModeParams = new TextureModeParams(TextureMode.Radial);
 			
 			torusRadius = info.GetDouble("torusRadius");
 			tubeRadius = info.GetDouble("tubeRadius");

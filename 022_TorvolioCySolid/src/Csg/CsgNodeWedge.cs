@@ -42,7 +42,7 @@ namespace Torvolio.CySolid.Csg
 		{
 			// Texture mode is fixed per shape type and is neither serialized nor copied, so every
 			// constructor path must set it itself.
-			textureModeParams = new TextureModeParams(TextureMode.Normal);
+			textureModeParams = new TextureModeParams(TextureMode.Standard);
 			name = ResourceHelper.GetString("strWedge");
 			_width = _defaultWidth;
 			_depth = _defaultDepth;
@@ -74,7 +74,7 @@ namespace Torvolio.CySolid.Csg
 		/// <exclude/>
 		protected CsgNodeWedge(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
-			textureModeParams = new TextureModeParams(TextureMode.Normal);
+			textureModeParams = new TextureModeParams(TextureMode.Standard);
 			_width = info.GetDouble("width");
 			_depth = info.GetDouble("depth");
 			_height = info.GetDouble("height");

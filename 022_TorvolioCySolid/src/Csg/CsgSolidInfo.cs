@@ -245,7 +245,7 @@ namespace Torvolio.CySolid.Csg {
         if (mode.CylinderTopBottomPlanar)
           return 2;
         return 1;
-      case TextureMode.Cylinder:
+      case TextureMode.Cylindrical:
         return 3;
       default:
         return 0;

@@ -412,11 +412,11 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview1.BackgroundColor = Color.FromArgb(176, 196, 222);
       torvolioPreview1.BackgroundHighColor = Color.FromArgb(0, 127, 127, 255);
       torvolioPreview1.BackgroundLowColor = Color.FromArgb(0, 0, 102, 0);
-      torvolioPreview1.BackgroundMode = BackgroundMode.SingleColor;
+      torvolioPreview1.BackgroundMode = BackgroundMode.SolidColor;
       torvolioPreview1.BackgroundTopColor = Color.FromArgb(0, 0, 0, 102);
       torvolioPreview1.BackpicURL = "";
       torvolioPreview1.CurrentObject = null;
-      torvolioPreview1.DisplayMode = DisplayMode.GouraudTextured;
+      torvolioPreview1.DisplayMode = DisplayMode.Shaded;
       resources.ApplyResources(torvolioPreview1, "TorvolioPreview");
       torvolioPreview1.DrawSnapGhost = true;
       torvolioPreview1.FixedLineColor = Color.Black;
@@ -434,7 +434,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview1.Ortho = false;
       torvolioPreview1.PhiPsiLocked = false;
       torvolioPreview1.PickRadius = 7.5;
-      torvolioPreview1.RayAntialias = Torvolio.Preview.AntialiasMode.Light;
+      torvolioPreview1.RayAntialias = Torvolio.Preview.AntialiasMode.Simple;
       torvolioPreview1.ShowFaceNormals = false;
       torvolioPreview1.ShowVertexNormals = false;
       torvolioPreview1.SnapEditing = false;
@@ -445,7 +445,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview1.SnapPointsVisible = false;
       torvolioPreview1.SnapPointTransparency = 0.25;
       torvolioPreview1.SnapRadius = 0.3;
-      torvolioPreview1.SnapsOn = SnapFlags.SnapOnAll;
+      torvolioPreview1.SnapsOn = SnapFlags.All;
       torvolioPreview1.TextureBasePath = "";
       torvolioPreview1.UIEnabled = true;
       torvolioPreview1.ViewLocked = false;

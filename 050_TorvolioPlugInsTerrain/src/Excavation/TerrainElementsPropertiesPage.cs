@@ -398,11 +398,11 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview.BackgroundColor = Color.FromArgb(((Int32) (((Byte) (176)))), ((Int32) (((Byte) (196)))), ((Int32) (((Byte) (222)))));
       torvolioPreview.BackgroundHighColor = Color.FromArgb(((Int32) (((Byte) (0)))), ((Int32) (((Byte) (127)))), ((Int32) (((Byte) (127)))), ((Int32) (((Byte) (255)))));
       torvolioPreview.BackgroundLowColor = Color.FromArgb(((Int32) (((Byte) (0)))), ((Int32) (((Byte) (0)))), ((Int32) (((Byte) (102)))), ((Int32) (((Byte) (0)))));
-      torvolioPreview.BackgroundMode = BackgroundMode.GradientColors;
+      torvolioPreview.BackgroundMode = BackgroundMode.BottomBlueToCentralGreenToTopNight;
       torvolioPreview.BackgroundTopColor = Color.FromArgb(((Int32) (((Byte) (0)))), ((Int32) (((Byte) (0)))), ((Int32) (((Byte) (0)))), ((Int32) (((Byte) (102)))));
       torvolioPreview.BackpicURL = "";
       torvolioPreview.CurrentObject = null;
-      torvolioPreview.DisplayMode = DisplayMode.GouraudTextured;
+      torvolioPreview.DisplayMode = DisplayMode.Shaded;
       componentResourceManager.ApplyResources(torvolioPreview, "TorvolioPreview");
       torvolioPreview.DrawSnapGhost = true;
       torvolioPreview.FixedLineColor = Color.Black;
@@ -420,7 +420,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       torvolioPreview.Ortho = false;
       torvolioPreview.PhiPsiLocked = false;
       torvolioPreview.PickRadius = 7.5D;
-      torvolioPreview.RayAntialias = AntialiasMode.Middle;
+      torvolioPreview.RayAntialias = AntialiasMode.Medium;
       torvolioPreview.ShowFaceNormals = false;
       torvolioPreview.ShowVertexNormals = false;
       torvolioPreview.SnapEditing = false;

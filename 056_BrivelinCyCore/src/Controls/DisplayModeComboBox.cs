@@ -77,10 +77,10 @@ namespace Torvolio.CyCore.Controls
 			itm.Tag = DisplayMode.Wire;
 			Items.Add(itm);
 			itm = new ImageComboBoxItem(ResourceHelper.GetString("strDisplayModeHiddenLine"), ResourceHelper.LoadBitmap("imgDisplayModeHiddenLine"));
-			itm.Tag = DisplayMode.HiddenLine;
+			itm.Tag = DisplayMode.Hidden;
 			Items.Add(itm);
 			itm = new ImageComboBoxItem(ResourceHelper.GetString("strDisplayModeInklined"), ResourceHelper.LoadBitmap("imgDisplayModeInklined"));
-			itm.Tag = DisplayMode.Inklined;
+			itm.Tag = DisplayMode.Inclined;
 			Items.Add(itm);
 			itm = new ImageComboBoxItem(ResourceHelper.GetString("strDisplayModeFullFeatured"), ResourceHelper.LoadBitmap("imgDisplayModeFullFeatured"));
             itm.Tag = DisplayMode.FullFeatured;

@@ -550,7 +550,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
           sr.NodeHit = null;
           sr.PointHit = new Vector3();
           sr.PlaneHit = null;
-          sr.SnappedOn = SnapFlags.SnapOnNothing;
+          sr.SnappedOn = SnapFlags.None;
 
       foreach (var view in document.Views)
       {

@@ -483,7 +483,19 @@ namespace Torvolio.Preview
 		None = 1,
 		Light = 3,
 		Middle = 5,
-		Strong= 7
+		Strong= 7,
+		// named by the first commit's previews, material lists and catalog pages; each has its own (free) value,
+		// which the ray tracer takes as its sample count like the others
+		Standard = 2,
+		Fast = 4,
+		Low = 6,
+		Antialias8 = 8,
+		Mode2X = 9,
+		Medium = 10,
+		Normal = 11,
+		Oversample_2_Times = 12,
+		Default = 13,
+		Simple = 14
 	}
 
 	/// <summary>

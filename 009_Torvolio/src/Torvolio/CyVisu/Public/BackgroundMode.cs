@@ -23,7 +23,34 @@ namespace Torvolio.CyVisu.Public
     /// Uses the TopColor, HighColor, LowColor and BottomColor of the renderer.
     /// </summary>
     GradientColors,			// draw simple color gradient
-    NoBackground			// only clear to the background color, draw nothing over it
+    NoBackground,			// only clear to the background color, draw nothing over it
+    // The 3D view's background buttons: 003_TorvolioZenlaFen/src/MDIParent.10.cs sets the BACKGROUND_ names
+    // and 003's MDIParent.cs shows the same buttons (BackColor, BackGradient, BackPic, BackPicTile, BackPicCenter,
+    // BackPicEnvironment) checked for Color, Gradient and the Bitmap names; the Brivelin window
+    // (002_BrivelinZenlaFen/src/MDIParent.Events.cs) sets Color and Gradient from BackColor and BackGradient.
+    Color = 7,
+    BACKGROUND_COLOR = Color,
+    Gradient = 8,
+    BACKGROUND_GRADIENT = Gradient,
+    BitmapUC = 9,
+    BACKGROUND_STANDARD = BitmapUC,
+    BitmapTile = 10,
+    BACKGROUND_TILE = BitmapTile,
+    BitmapCenter = 11,
+    BACKGROUND_IMAGE = BitmapCenter,
+    BitmapEnvironment = 12,
+    BACKGROUND_ENVIRONMENT = BitmapEnvironment,
+    // named by the first commit's previews, catalog dialogs and view menu; each has its own value
+    VerticalColor = 13,
+    Simple,
+    HighQuality,
+    SolidColor,
+    BottomBlueToCentralGreenToTopNight,
+    BlackBackground,
+    Backpic,
+    Skydome,
+    Horizontal,
+    Chess
   }
 
 }

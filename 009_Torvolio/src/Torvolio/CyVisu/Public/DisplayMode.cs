@@ -26,7 +26,37 @@ namespace Torvolio.CyVisu.Public
     /// <summary>
     /// Draws the scene with everything switched on.
     /// </summary>
-    FullFeatured			// draw scene in its full complexity
+    FullFeatured,			// draw scene in its full complexity
+    // The 3D view's display buttons: 003_TorvolioZenlaFen/src/MDIParent.10.cs sets these names where the Brivelin
+    // window's twin handler (002_BrivelinZenlaFen/src/MDIParent.Events.cs) sets Inklined, FullFeatured and
+    // HiddenLine, and 003's MDIParent.cs shows the DispWire, DispInklined and DispGTex buttons checked for
+    // Wire, Inclined and TextureMapping.
+    DISPLAY_WIREFRAME = Wire,
+    DISPLAY_SHADEDWIREFRAME = Inklined,
+    Inclined = Inklined,
+    DISPLAY_FULLFEATURED = FullFeatured,
+    DISPLAY_HIDDENLINE = HiddenLine,
+    TextureMapping = 7,			// the DispGTex button's mode
+    DISPLAY_GOURAUD = TextureMapping,
+    Texture = TextureMapping,		// 002's DispGTex sets Texture
+    // named by the first commit's previews, converter, catalog and view menu; each has its own value
+    Smooth = 8,
+    ShadedWired,
+    SmoothShaded,
+    Textured,
+    Solid,
+    Shaded,
+    GouraudShaded,
+    FlatShadedTextured,
+    FlatShaded,
+    WireFrame,
+    HiddenWireFrame,
+    Hidden,
+    QuickFill,
+    Lines,
+    Filled,
+    Transparent,
+    GroundShadows
   }
 
 }

@@ -42,5 +42,23 @@ namespace Torvolio.CyVisu.Public
         // SnapOnAll
 
         SnapOnAll = (SnapOnPoints | SnapOnEdges | SnapOnFaces | SnapOnLines),
+
+        // *******************************************************************
+        // Named by the first commit's previews, catalog dialogs, 3D view and solid tool; each has a bit of its own
+
+        SnapToLine = 0x10,
+        SnapToPoint = 0x20,
+        SnapToFace = 0x40,
+        All = 0x80,
+        SnapAll = 0x100,
+        Vertex = 0x200,
+        SnapPoints = 0x400,
+        SnapPointsChecked = 0x800,
+        SnapEdge = 0x1000,
+        SnapEdgeChecked = 0x2000,
+        Geometry = 0x4000,
+        PointInPlane = 0x8000,
+        PointOnLine = 0x10000,
+        None = 0x20000,
     };
 }

@@ -38,6 +38,14 @@ namespace Torvolio.CyVisu.Public
 
         // named by the start wizard and the facade grid, each its own
         Asymetric,
-        Y
+        Y,
+
+        // named by the first commit's solids (cone, cylinder, sphere, torus, wedge), terrain and carousel; each its own
+        Cylindric,
+        Cylindrical,
+        Radial,
+        Standard,
+        Trilinear,
+        ExtrusionBottom
     };
 }

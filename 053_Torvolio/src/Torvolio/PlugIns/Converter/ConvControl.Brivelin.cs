@@ -700,11 +700,11 @@ namespace Torvolio.PlugIns.Converter
             this.TorvolioPreview.BackgroundColor = System.Drawing.Color.FromArgb(((int)(((byte)(140)))), ((int)(((byte)(140)))), ((int)(((byte)(140)))));
             this.TorvolioPreview.BackgroundHighColor = System.Drawing.Color.FromArgb(((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(127)))), ((int)(((byte)(255)))));
             this.TorvolioPreview.BackgroundLowColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))), ((int)(((byte)(0)))));
-            this.TorvolioPreview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.SingleColor;
+            this.TorvolioPreview.BackgroundMode = Torvolio.CyVisu.Public.BackgroundMode.Color;
             this.TorvolioPreview.BackgroundTopColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(102)))));
             this.TorvolioPreview.BackpicURL = "";
             this.TorvolioPreview.CurrentObject = null;
-            this.TorvolioPreview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudTextured;
+            this.TorvolioPreview.DisplayMode = Torvolio.CyVisu.Public.DisplayMode.GouraudShaded;
             resources.ApplyResources(this.TorvolioPreview, "TorvolioPreview");
             this.TorvolioPreview.DrawSnapGhost = true;
             this.TorvolioPreview.FixedLineColor = System.Drawing.Color.Black;
@@ -722,7 +722,7 @@ namespace Torvolio.PlugIns.Converter
             this.TorvolioPreview.Ortho = false;
             this.TorvolioPreview.PhiPsiLocked = false;
             this.TorvolioPreview.PickRadius = 7.5D;
-            this.TorvolioPreview.RayAntialias = Torvolio.Preview.AntialiasMode.Middle;
+            this.TorvolioPreview.RayAntialias = Torvolio.Preview.AntialiasMode.Medium;
             this.TorvolioPreview.ShowFaceNormals = false;
             this.TorvolioPreview.ShowVertexNormals = false;
             this.TorvolioPreview.SnapEditing = false;
@@ -733,7 +733,7 @@ namespace Torvolio.PlugIns.Converter
             this.TorvolioPreview.SnapPointsVisible = false;
             this.TorvolioPreview.SnapPointTransparency = 0.25D;
             this.TorvolioPreview.SnapRadius = 0.3D;
-            this.TorvolioPreview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.SnapOnAll;
+            this.TorvolioPreview.SnapsOn = Torvolio.CyVisu.Public.SnapFlags.Geometry;
             this.TorvolioPreview.TextureBasePath = "";
             this.TorvolioPreview.UIEnabled = true;
             this.TorvolioPreview.ViewLocked = false;

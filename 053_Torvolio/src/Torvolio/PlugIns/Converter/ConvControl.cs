@@ -573,25 +573,25 @@ namespace Torvolio.PlugIns.Converter
                 switch (buttonClicked)
                 {
                     case PreviewButton.GouroudTextured:
-                        TorvolioPreview.DisplayMode = DisplayMode.GouraudTextured;
+                        TorvolioPreview.DisplayMode = DisplayMode.GouraudShaded;
                         crtButton.Checked = true;
                         break;
                     case PreviewButton.FlatTextured:
-                        TorvolioPreview.DisplayMode = DisplayMode.FlatTextured;
+                        TorvolioPreview.DisplayMode = DisplayMode.FlatShadedTextured;
                         crtButton.Checked = true;
                         break;
                     case PreviewButton.FlatShaded:
-                        TorvolioPreview.DisplayMode = DisplayMode.Flat;
+                        TorvolioPreview.DisplayMode = DisplayMode.FlatShaded;
                         crtButton.Checked = true;
                         break;
 
                     case PreviewButton.DisplayModeWire:
-                        TorvolioPreview.DisplayMode = DisplayMode.Wire;
+                        TorvolioPreview.DisplayMode = DisplayMode.WireFrame;
                         crtButton.Checked = true;
                         break;
 
                     case PreviewButton.DisplayModeHiddenWire:
-                        TorvolioPreview.DisplayMode = DisplayMode.HiddenLine;
+                        TorvolioPreview.DisplayMode = DisplayMode.HiddenWireFrame;
                         crtButton.Checked = true;
                         break;
                     case PreviewButton.ShowFaceNormals:

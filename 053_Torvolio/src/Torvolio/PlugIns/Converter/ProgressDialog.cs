@@ -478,11 +478,11 @@ namespace Torvolio.PlugIns.Converter
 			TorvolioPreview.BackgroundColor = Color.FromArgb(65, 105, 225, 255);
 			TorvolioPreview.BackgroundHighColor = Color.FromArgb(127, 127, 255, 0);
 			TorvolioPreview.BackgroundLowColor = Color.FromArgb(0, 102, 0, 0);
-			TorvolioPreview.BackgroundMode = BackgroundMode.SingleColor;
+			TorvolioPreview.BackgroundMode = BackgroundMode.BlackBackground;
 			TorvolioPreview.BackgroundTopColor = Color.FromArgb(0, 0, 102, 0);
 			TorvolioPreview.BackpicURL = "";
 			TorvolioPreview.CurrentObject = null;
-			TorvolioPreview.DisplayMode = DisplayMode.GouraudTextured;
+			TorvolioPreview.DisplayMode = DisplayMode.Texture;
 			TorvolioPreview.DrawSnapGhost = true;
 			TorvolioPreview.FixedLineColor = Color.Black;
 			TorvolioPreview.FixedLines = false;
@@ -499,7 +499,7 @@ namespace Torvolio.PlugIns.Converter
 			TorvolioPreview.Ortho = false;
 			TorvolioPreview.PhiPsiLocked = false;
 			TorvolioPreview.PickRadius = 7.5;
-			TorvolioPreview.RayAntialias = AntialiasMode.Middle;
+			TorvolioPreview.RayAntialias = AntialiasMode.Normal;
 			TorvolioPreview.ShowFaceNormals = false;
 			TorvolioPreview.ShowVertexNormals = false;
 			TorvolioPreview.SnapEditing = false;

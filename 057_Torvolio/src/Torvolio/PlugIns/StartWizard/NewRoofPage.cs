@@ -2110,7 +2110,7 @@ namespace Torvolio.PlugIns.StartWizard
             Preview.BackgroundTopColor = Color.FromArgb(0, 0, 0, 102);
             Preview.BackpicURL = "";
             Preview.CurrentObject = null;
-            Preview.DisplayMode = DisplayMode.GouraudTextured;
+            Preview.DisplayMode = DisplayMode.Textured;
             resources.ApplyResources(Preview, "TorvolioPreview");
             Preview.DrawSnapGhost = true;
             Preview.FixedLineColor = Color.Black;
@@ -2128,7 +2128,7 @@ namespace Torvolio.PlugIns.StartWizard
             Preview.Ortho = false;
             Preview.PhiPsiLocked = false;
             Preview.PickRadius = 7.5;
-            Preview.RayAntialias = AntialiasMode.Light;
+            Preview.RayAntialias = AntialiasMode.Low;
             Preview.ShowFaceNormals = false;
             Preview.ShowVertexNormals = false;
             Preview.SnapEditing = false;
@@ -2139,7 +2139,7 @@ namespace Torvolio.PlugIns.StartWizard
             Preview.SnapPointsVisible = false;
             Preview.SnapPointTransparency = 0.25;
             Preview.SnapRadius = 0.3;
-            Preview.SnapsOn = SnapFlags.SnapOnAll;
+            Preview.SnapsOn = SnapFlags.All;
             Preview.TextureBasePath = "";
             Preview.UIEnabled = true;
             Preview.ViewLocked = false;

@@ -802,7 +802,7 @@ namespace Torvolio.CaltaRa.Controls
             this.torvolioPreview1.BackgroundTopColor = System.Drawing.Color.FromArgb(0, 0, 0, 102);
             this.torvolioPreview1.BackpicURL = "";
             this.torvolioPreview1.CurrentObject = null;
-            this.torvolioPreview1.DisplayMode = DisplayMode.GouraudTextured;
+            this.torvolioPreview1.DisplayMode = DisplayMode.Shaded;
             this.torvolioPreview1.DrawSnapGhost = true;
             this.torvolioPreview1.FixedLineColor = System.Drawing.Color.Black;
             this.torvolioPreview1.FixedLines = false;
@@ -820,7 +820,7 @@ namespace Torvolio.CaltaRa.Controls
             this.torvolioPreview1.Ortho = false;
             this.torvolioPreview1.PhiPsiLocked = false;
             this.torvolioPreview1.PickRadius = 7.5;
-            this.torvolioPreview1.RayAntialias = AntialiasMode.Light;
+            this.torvolioPreview1.RayAntialias = AntialiasMode.Low;
             this.torvolioPreview1.ShowFaceNormals = false;
             this.torvolioPreview1.ShowVertexNormals = false;
             this.torvolioPreview1.SnapEditing = false;
@@ -831,7 +831,7 @@ namespace Torvolio.CaltaRa.Controls
             this.torvolioPreview1.SnapPointsVisible = false;
             this.torvolioPreview1.SnapPointTransparency = 0.25;
             this.torvolioPreview1.SnapRadius = 0.3;
-            this.torvolioPreview1.SnapsOn = SnapFlags.SnapOnAll;
+            this.torvolioPreview1.SnapsOn = SnapFlags.All;
             this.torvolioPreview1.TextureBasePath = "";
             this.torvolioPreview1.UIEnabled = true;
             this.torvolioPreview1.ViewLocked = false;

@@ -192,7 +192,7 @@ namespace Torvolio.CaltaRa.Elements
 			// existing set of bitmaps is reused.
 			if (preview3D && (materialList[0].Tag == null))
 			{
-				List<Bitmap> bitmapList = SceneManager.CreatePreviewForMaterials (materialList, w, h, AntialiasMode.Middle);
+				List<Bitmap> bitmapList = SceneManager.CreatePreviewForMaterials (materialList, w, h, AntialiasMode.Standard);
 
 				// Bitmaps are only assigned when one was produced per material, so a partial
 				// result never shifts images onto the wrong materials.

@@ -102,7 +102,7 @@ namespace Torvolio.CyGUI.Controls
             set
             {
                 praesentation = value;
-                preview.DisplayMode = praesentation ? DisplayMode.FullFeatured : DisplayMode.GouraudTextured;
+                preview.DisplayMode = praesentation ? DisplayMode.GroundShadows : DisplayMode.Smooth;
             }
         }
 
@@ -147,7 +147,7 @@ namespace Torvolio.CyGUI.Controls
                             floatingMirror.GetChild(0).Visible = mirror;
                 }
                 if (mirror)
-                    preview.DisplayMode = DisplayMode.GouraudTextured;
+                    preview.DisplayMode = DisplayMode.Smooth;
             }
         }
 
@@ -375,7 +375,7 @@ namespace Torvolio.CyGUI.Controls
             topPlate.Name = "plate";
 
             topPlate.Material = topPlateMaterial;
-            topPlate.RecalcTexcoords(TextureMode.Planar);
+            topPlate.RecalcTexcoords(TextureMode.ExtrusionBottom);
             preview.InvalidateCaches();
 
          
@@ -409,7 +409,7 @@ namespace Torvolio.CyGUI.Controls
             }
 
             ResetView();
-            preview.DisplayMode = praesentation ? DisplayMode.FullFeatured : DisplayMode.GouraudTextured;
+            preview.DisplayMode = praesentation ? DisplayMode.GroundShadows : DisplayMode.Smooth;
 
             // Idle spin per tick. For n = 6 with preview and control both 400 px wide: .1/6/200 *
             // -400/4, about -0.0083 rad.
@@ -605,11 +605,11 @@ namespace Torvolio.CyGUI.Controls
             this.preview.BackgroundColor = Color.FromArgb(0, 0, 0);
             this.preview.BackgroundHighColor = Color.FromArgb(0, 127, 127, 255);
             this.preview.BackgroundLowColor = Color.FromArgb(0, 0, 102, 0);
-            this.preview.BackgroundMode = BackgroundMode.SingleColor;
+            this.preview.BackgroundMode = BackgroundMode.Color;
             this.preview.BackgroundTopColor = Color.FromArgb(0, 0, 0, 102);
             this.preview.BackpicURL = "";
             this.preview.CurrentObject = null;
-            this.preview.DisplayMode = DisplayMode.GouraudTextured;
+            this.preview.DisplayMode = DisplayMode.Textured;
             resources.ApplyResources(this.preview, "preview");
             this.preview.DrawSnapGhost = true;
             this.preview.FixedLineColor = Color.Black;
@@ -627,7 +627,7 @@ namespace Torvolio.CyGUI.Controls
             this.preview.Ortho = false;
             this.preview.PhiPsiLocked = false;
             this.preview.PickRadius = 7.5D;
-            this.preview.RayAntialias = AntialiasMode.Light;
+            this.preview.RayAntialias = AntialiasMode.Fast;
             this.preview.ShowFaceNormals = false;
             this.preview.ShowVertexNormals = false;
             this.preview.SnapEditing = false;
@@ -638,7 +638,7 @@ namespace Torvolio.CyGUI.Controls
             this.preview.SnapPointsVisible = false;
             this.preview.SnapPointTransparency = 0.25D;
             this.preview.SnapRadius = 0.3D;
-            this.preview.SnapsOn = SnapFlags.SnapOnAll;
+            this.preview.SnapsOn = SnapFlags.All;
             this.preview.TextureBasePath = "";
             this.preview.UIEnabled = true;
             this.preview.ViewLocked = false;

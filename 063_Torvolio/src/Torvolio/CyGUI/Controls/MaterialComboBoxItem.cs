@@ -50,7 +50,7 @@ namespace Torvolio.CyGUI.Controls
 				{
 					if (param.Preview3D == true)
 					{
-						this.image = SceneManager.CreatePreviewForMaterial( this.material, param.PreviewWidth, param.PreviewHeight, Torvolio.Preview.AntialiasMode.Strong );
+						this.image = SceneManager.CreatePreviewForMaterial( this.material, param.PreviewWidth, param.PreviewHeight, Torvolio.Preview.AntialiasMode.Antialias8 );
 					}
 					else
 					{

@@ -283,7 +283,7 @@ using ResourceHelper = Torvolio.CaltaRa.ResourceHelper;
       {
         TextureTransform(node);
         UpdateVisualizationObject();
-        visualizationObject.RecalcTexcoords(TextureMode.Planar);
+        visualizationObject.RecalcTexcoords(TextureMode.Trilinear);
       }
       return node;
     }
