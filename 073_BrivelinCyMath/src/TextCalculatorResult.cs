@@ -14,5 +14,11 @@ namespace Torvolio.CyMath
     /// The text is empty or no valid expression.
     /// </summary>
     SyntaxError,
+
+    /// <summary>
+    /// The Torvolio NC parameter value keeps a result only for NO_ERROR where its Brivelin copy
+    /// (066_Torvolio/src/Brivelin/BridaRen/NcParaValue.cs, ComputeValues) tests the default (zero) result.
+    /// </summary>
+    NO_ERROR = Success,
   }
 }

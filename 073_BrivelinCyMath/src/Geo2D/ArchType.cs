@@ -19,5 +19,7 @@ namespace Torvolio.CyMath.Geo2D
     ThreeCentered,
     /// <summary>Quarter ellipse rising over the whole span from the left springing point to the apex at the right end.</summary>
     QuarterTurn,
+    /// <summary>Named by the first commit's casement parameters; drawn as the half ellipse like Semi.</summary>
+    SemiCircular,
   }
 }

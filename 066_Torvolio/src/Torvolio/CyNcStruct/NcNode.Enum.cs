@@ -54,7 +54,9 @@ namespace Torvolio.CyNcStruct
 		/// <summary>(7) left middle</summary>
 		eLeftMiddle=7,
 		/// <summary>(8) Right midlle</summary>
-		eRightMiddle=8
+		eRightMiddle=8,
+		/// <summary>(9) named by the first commit's steel girder tool; its own value</summary>
+		calcLine=9
 	}
 
 	/// <summary>

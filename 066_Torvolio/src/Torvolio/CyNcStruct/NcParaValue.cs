@@ -293,7 +293,7 @@ namespace Torvolio.CyNcStruct
                 double d = Torvolio.CyMath.TextCalculator.Calculate(val, out mR);
 
                 // On a calculator error the previous value is kept and no error is reported.
-                if(mR==Torvolio.CyMath.TextCalculatorResult.Success)
+                if(mR==Torvolio.CyMath.TextCalculatorResult.NO_ERROR)
                     mDoubleVal = d;
 				return;
 			}

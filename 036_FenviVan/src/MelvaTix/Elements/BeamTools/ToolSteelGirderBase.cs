@@ -152,7 +152,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             {
                 this.P2 = new Vector3(this.targetPoint);
 
-                ParaSteelGirderProps.AxisPosture = eAxisPosture.eCenter;
+                ParaSteelGirderProps.AxisPosture = eAxisPosture.calcLine;
 
                 Line3 axis = new Line3(P1, P2);
 
@@ -161,7 +161,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                 BaseSteelGirderProperties girderProps = ParaSteelGirderProps.Clone() as
                     BaseSteelGirderProperties;
 
-                girderProps.AxisPosture = eAxisPosture.eCenter;
+                girderProps.AxisPosture = eAxisPosture.calcLine;
 
                 BaseSteelGirder girder = new BaseSteelGirder(base.Document,
                                 locMat,

@@ -366,7 +366,9 @@ namespace Torvolio.CyNcStruct.CAM
 			/// <summary>concave</summary>
 			concave, 
 			/// <summary>convex</summary>
-			convex
+			convex,
+			/// <summary>named by the first commit's roof cladder; its own value</summary>
+			VT_Left
 		}
 
 		#region main-structures

@@ -297,7 +297,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
       }
       else if (!this.chkThreeCentered.Checked && (aArch.ArchType == ArchType.ThreeCentered))
       {
-        aArch.ArchType = Torvolio.CyMath.Geo2D.ArchType.Semi;
+        aArch.ArchType = Torvolio.CyMath.Geo2D.ArchType.SemiCircular;
         this.FireParameterChanged();
       }
     }

@@ -1367,7 +1367,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 											planeCount++;
 											// The V-cut (its type chosen by the saw) is used only when
 											// a second plane from the opposite hip was added.
-											cutType = CncSaws.eVCutTyp.automatic;
+											cutType = CncSaws.eVCutTyp.VT_Left;
 										}
 									}
 									break;
