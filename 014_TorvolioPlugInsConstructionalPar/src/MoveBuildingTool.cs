@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					{
 						Poly2List poly2List = new Poly2List();
 						foreach (Poly3 poly3 in this.outlines)
-						    poly2List.Add(new Poly2(poly3, Util.AxisType.ZAxis) );
+						    poly2List.Add(new Poly2(poly3, Util.AxisType.axisZ) );
 
 						// Example: outlines spanning x 0..20 and y 0..10 give a reference point of
 						// (10, 5).

@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					{
 						Poly2List poly2List = new Poly2List();
 						foreach (Poly3 poly3 in this.outlines)
-						    poly2List.Add(new Poly2(poly3, Util.AxisType.ZAxis));
+						    poly2List.Add(new Poly2(poly3, Util.AxisType.axisZ));
 
 						Vector2 bbCenter = poly2List.GetBBox().GetCenter();
 						this.referencePoint = new Vector3(bbCenter);

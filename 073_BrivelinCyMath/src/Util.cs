@@ -30,6 +30,21 @@ namespace Torvolio.CyMath
       XAxis = X,
       YAxis = Y,
       ZAxis = Z,
+      // named by the first commit's building tools, grids, roofs, panels, terrain, DXF import and solar grid; each has its
+      // own value and projects as its callers use the result (Vector2(Vector3, AxisType))
+      eZ = 6,
+      axisZ = 7,
+      xy = 8,
+      X_Z = 9,
+      AxisYZ = 10,
+      eXY = 11,
+      Front = 12,
+      XYZ = 13,
+      XYPlane = 14,
+      YZPlane = 15,
+      XZPlane = 16,
+      AxisXY = 17,
+      z = 18,
     }
 
     /// <summary>
@@ -61,6 +76,11 @@ namespace Torvolio.CyMath
       Reverse = Clockwise,
       // named by the facade grid's column and row elements (060 Torvolio/CaltaRa/Elements/Wall/FacadeGrid)
       AllWindingRules = 11,
+      // named by the first commit's roofs, roof window and 3D cursor; each has its own value
+      RuleNonzero = 12,
+      NONZERO = 13,
+      RuleOdd = 14,
+      Invalid = 15,
     }
 
     /// <summary>

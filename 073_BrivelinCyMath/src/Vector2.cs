@@ -73,11 +73,14 @@ namespace Torvolio.CyMath
       {
         case Util.AxisType.X:
         case Util.AxisType.YZ:
+        case Util.AxisType.AxisYZ:
           this.x = v.y;
           this.y = v.z;
           break;
         case Util.AxisType.Y:
         case Util.AxisType.XZ:
+        case Util.AxisType.X_Z:
+        case Util.AxisType.Front:
           this.x = v.x;
           this.y = v.z;
           break;

@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			Poly2 result = null;
 			if (poly2List.Count > 0)
 			{
-				return new Poly2(new Poly3(poly2List.ConvexHull(), 0.0), AxisType.ZAxis);
+				return new Poly2(new Poly3(poly2List.ConvexHull(), 0.0), AxisType.eZ);
 			}
 			ViewMan2D viewMan2D = null;
 			foreach (IView view in settings.SourceDoc.Views)

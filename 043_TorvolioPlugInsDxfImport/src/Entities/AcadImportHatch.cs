@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
             // callers must accept null.
             if (this.poly.Points.Count > 0)
             {
-                return new V2DPolygon(new Poly2(this.poly, AxisType.Z), this.fillPropsField, this.linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
+                return new V2DPolygon(new Poly2(this.poly, AxisType.XYZ), this.fillPropsField, this.linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
             }
             return null;
         }

@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
         public override V2DObject CreateV2DObject()
         {
             // Unlike the hatch, the polygon is always returned here, even when it has no points.
-            return new V2DPolygon(new Poly2(this.polyField, AxisType.Z), this.fillPropsField, this.linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
+            return new V2DPolygon(new Poly2(this.polyField, AxisType.XYZ), this.fillPropsField, this.linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
         }
 
         public override void AddBounds(BBox2 boundingBox)

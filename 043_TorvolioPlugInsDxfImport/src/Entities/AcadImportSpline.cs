@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.DxfImport.Entities
         {
             // The spline is approximated again on every call, and the fill is empty so only the
             // outline is drawn.
-            return new V2DPolygon(new Poly2(splineField.Discretize(), AxisType.Z), HatchFillProperties.Empty, linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
+            return new V2DPolygon(new Poly2(splineField.Discretize(), AxisType.XYZ), HatchFillProperties.Empty, linePropsField, V2DObjectBehaviorFlags.Selectable | V2DObjectBehaviorFlags.Printable | V2DObjectBehaviorFlags.Exportable);
         }
 
         public override void AddBounds(BBox2 boundingBox)

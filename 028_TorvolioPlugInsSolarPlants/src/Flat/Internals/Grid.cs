@@ -2161,7 +2161,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Internals
             {
                 // Contour 0 is the outer boundary. Any further contours are cut-outs, and Compute
                 // relies on this order.
-                contour.Contours.Add(new Poly2(poly3, Util.AxisType.XY));
+                contour.Contours.Add(new Poly2(poly3, Util.AxisType.xy));
 
             }
 

@@ -1402,7 +1402,7 @@ namespace FenviVan.MelvaTix.Tools
                 }
                 p2.Points.Add(toolMulti3D.ReferenceplaneMatrixInvers.MultPointUV(point));
                 double z = 0.001;
-                p2.Winding = Util.WindingRule.NonZero;
+                p2.Winding = Util.WindingRule.NONZERO;
 
                 foreach (Vector2 v in p2.Points)
                 {

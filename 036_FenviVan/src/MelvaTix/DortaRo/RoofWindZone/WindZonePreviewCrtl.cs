@@ -268,7 +268,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
             if (flatRoof != null)
             {
                 view.AddPoly(
-                    new Poly2(flatRoof.FlatRoofProps.OutsidePoly, AxisType.XZ),
+                    new Poly2(flatRoof.FlatRoofProps.OutsidePoly, AxisType.X_Z),
                     10,
                     Filled2DType.Poly,
                     polyProps,
@@ -285,7 +285,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                     if (surf.RoofSurface != null)
                     {
                         view.AddPoly(
-                            new Poly2(surf.RoofSurface, AxisType.XZ),
+                            new Poly2(surf.RoofSurface, AxisType.X_Z),
                             10,
                             Filled2DType.Poly,
                             polyProps,

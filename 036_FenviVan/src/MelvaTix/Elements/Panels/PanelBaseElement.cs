@@ -568,7 +568,7 @@ namespace FenviVan.MelvaTix.Elements.Panels {
                             op_part.Split(new_plane, op_split1, op_split2, 9999);
                             Poly3ExList pl = op_split2.GetFacesPolysMaterialSpecific(9999, true);
                             if (pl != null && pl.Count > 0) {
-                                Poly2 pkt_poly = new Poly2(pl[0].Contours[0], AxisType.YZ);
+                                Poly2 pkt_poly = new Poly2(pl[0].Contours[0], AxisType.AxisYZ);
 
                                 // Degenerate outlines, with fewer than three points or an area of
                                 // 1e-5 or less, make no pocket. The opening is still counted as

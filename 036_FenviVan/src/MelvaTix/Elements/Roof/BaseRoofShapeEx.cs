@@ -617,7 +617,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 					// matching surface, so it can appear in the list more than once.
 					foreach (BaseRoofSurface drs in rsList)
 						if (!drs.ParentCreaseElement.CreaseProperties.Data.IsVerge && drs.RoofSurface != null)
-							if (new Poly2(drs.RoofSurface, AxisType.XY).IsAnyPointInside(chimPoly2))
+							if (new Poly2(drs.RoofSurface, AxisType.eXY).IsAnyPointInside(chimPoly2))
 							{
 								if (this.TempChimneyClippSolidList != null)
 									chimList.Add(chim);

@@ -406,8 +406,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
 		{
 			try
 			{
-				Poly2 poly = new Poly2(outer, Util.AxisType.XZ);
-				Poly2 poly2 = new Poly2(hole, Util.AxisType.XZ);
+				Poly2 poly = new Poly2(outer, Util.AxisType.Front);
+				Poly2 poly2 = new Poly2(hole, Util.AxisType.Front);
 				var points = poly2.Points;
 				foreach (Vector2 pscr in points)
 				{
@@ -547,10 +547,10 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				Poly3List poly3List2 = new Poly3List();
 				foreach (Poly3Ex item in polys)
 				{
-					poly3List.Add(new Poly3(new Poly2(item.Contours[0], Util.AxisType.XZ)));
+					poly3List.Add(new Poly3(new Poly2(item.Contours[0], Util.AxisType.Front)));
 					for (int i = 1; i < item.Contours.Count; i++)
 					{
-						poly3List2.Add(new Poly3(new Poly2(item.Contours[i], Util.AxisType.XZ)));
+						poly3List2.Add(new Poly3(new Poly2(item.Contours[i], Util.AxisType.Front)));
 					}
 				}
 				Poly3List poly3List3 = Poly3W.Union(poly3List);

@@ -435,7 +435,7 @@ namespace Torvolio.CaltaRa.Elements
 
 			Poly2 poly = contour.GetPolygon();
 			// Winding is set to Invalid, a value the polygon is left with.
-			poly.Winding = WindingRule.None;
+			poly.Winding = WindingRule.Invalid;
 
 			if (!Util.NearZero(refNormalRotation))
 				poly.Rotate(refNormalRotation);

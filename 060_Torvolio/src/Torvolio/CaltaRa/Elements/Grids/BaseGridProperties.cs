@@ -679,7 +679,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 				Poly2Ex poly2Ex = new Poly2Ex();
 				foreach (Poly3 contour in item.Contours)
 				{
-					poly2Ex.AddContour(new Poly2(contour, AxisType.XY));
+					poly2Ex.AddContour(new Poly2(contour, AxisType.XYPlane));
 				}
 				list.Add(poly2Ex);
 			}
@@ -703,7 +703,7 @@ namespace Torvolio.CaltaRa.Elements.Grids
 				Poly2List poly2List2 = new Poly2List();
 				foreach (Poly3Ex current in transformedExContours)
 				{
-					poly2List2.Add(new Poly2(current[0], AxisType.XY));
+					poly2List2.Add(new Poly2(current[0], AxisType.XYPlane));
 				}
 				Poly2List poly2List3 = null;
 				foreach (Poly2 current2 in poly2List)
@@ -946,22 +946,22 @@ namespace Torvolio.CaltaRa.Elements.Grids
 			double maxX = double.MinValue;
 			foreach (Poly3 current2 in poly3List)
 			{
-				double y = current2.GetPointMin(AxisType.YZ).y;
+				double y = current2.GetPointMin(AxisType.YZPlane).y;
 				if (minY > y)
 				{
 					minY = y;
 				}
-				double x = current2.GetPointMin(AxisType.XZ).x;
+				double x = current2.GetPointMin(AxisType.XZPlane).x;
 				if (minX > x)
 				{
 					minX = x;
 				}
-				double y2 = current2.GetPointMax(AxisType.YZ).y;
+				double y2 = current2.GetPointMax(AxisType.YZPlane).y;
 				if (maxY < y2)
 				{
 					maxY = y2;
 				}
-				double x2 = current2.GetPointMax(AxisType.XZ).x;
+				double x2 = current2.GetPointMax(AxisType.XZPlane).x;
 				if (maxX < x2)
 				{
 					maxX = x2;

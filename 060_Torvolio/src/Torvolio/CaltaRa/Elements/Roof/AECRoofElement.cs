@@ -1327,7 +1327,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 {
                     poly2.Points.RemoveColinearPoints(poly2.Closed); // remove colinear points
                 }
-                poly2.Winding = Util.WindingRule.NonZero;     // holes has to be in opposite winding direction, as well as to 'polygonPlane'
+                poly2.Winding = Util.WindingRule.RuleNonzero;     // holes has to be in opposite winding direction, as well as to 'polygonPlane'
                 Poly3 polyAtZLow = new Poly3(poly2, zLow);
 
                 Vector3 sweepVector = new Vector3(0, 0, height);
@@ -1654,7 +1654,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
             rfs.Points.Clear();
             surf1.Transform(mat1);
-            Poly2 surfPoly = new Poly2(surf1, Util.AxisType.Z);
+            Poly2 surfPoly = new Poly2(surf1, Util.AxisType.AxisXY);
             surfPoly.Inflate(dEdgeOffset);
             Poly3 surf2 = new Poly3(surfPoly);
             if (!keepInPlane)
@@ -2573,7 +2573,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
             // The collected segments are joined into polygons, and the length is the sum of their
             // perimeters.
-            Poly3List linePolyList = linelist1.CreatePolygons(false, Util.WindingRule.Odd);
+            Poly3List linePolyList = linelist1.CreatePolygons(false, Util.WindingRule.RuleOdd);
 
             if (linePolyList != null && linePolyList.Count > 0)
             {

@@ -118,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			if (viewMan is ViewManTopView) {
 				// Plan view draws the current outline as a closed, filled polygon projected to z =
 				// 0.
-				Poly2  poly2      = new Poly2(elementPolygon, AxisType.Z);
+				Poly2  poly2      = new Poly2(elementPolygon, AxisType.z);
 				poly2.Closed      = true;
 				viewMan.InsertPoly2(this, poly2, Props.LineProps, Props.FillProps,
 					V2DObjectBehaviorFlags.Default);
@@ -298,7 +298,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain {
 			get  {
 				TerrainElementWaterProperties	tup	= Props;
 				// The outline is flattened to z = 0 through a 2D projection.
-				if (tup != null) return new Poly3(new Poly2(tup.Poly, AxisType.Z));
+				if (tup != null) return new Poly3(new Poly2(tup.Poly, AxisType.z));
 				return null;
 			}
 		}
