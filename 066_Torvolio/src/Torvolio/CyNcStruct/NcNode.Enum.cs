@@ -22,7 +22,14 @@ namespace Torvolio.CyNcStruct
 		/// <summary>(5) front</summary>
 		eFront		= 5, 
 		/// <summary>(6) back</summary>
-		eBack		= 6
+		eBack		= 6,
+		/// <summary>Pages the first commit's beam page, panels, CAM parameters and roof bill of quantities name; each has its own value.</summary>
+		eLoc_Pkt	= 7,
+		ePageZ		= 8,
+		ePage4Side	= 9,
+		Front		= 10,
+		Cross		= 11,
+		none		= 12
 	}
 
 	/// <summary>
@@ -47,7 +54,9 @@ namespace Torvolio.CyNcStruct
 		/// <summary>(7) left middle</summary>
 		eLeftMiddle=7,
 		/// <summary>(8) Right midlle</summary>
-		eRightMiddle=8
+		eRightMiddle=8,
+		/// <summary>(9) named by the first commit's steel girder tool; its own value</summary>
+		calcLine=9
 	}
 
 	/// <summary>
@@ -104,6 +113,20 @@ namespace Torvolio.CyNcStruct
 		/// <summary>
 		/// (4) additions to the current branch
 		/// </summary>
-  	eAddNode		=4
+  	eAddNode		=4,
+		/// <summary>Names the first commit's CAM parameter classes set; each has its own value.</summary>
+		Difference	= 5,
+		eDiff	= 6,
+		Minus	= 7,
+		CUT	= 8,
+		INTERSECT	= 9,
+		DIFF	= 10,
+		ADD	= 11,
+		subtract	= 12,
+		plus	= 13,
+		cut	= 14,
+		Plus	= 15,
+		SUB	= 16,
+		eMin	= 17
 	}
 }

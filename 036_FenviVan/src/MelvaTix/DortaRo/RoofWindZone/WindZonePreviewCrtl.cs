@@ -235,7 +235,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 LineStyle.Solid, 1, boundaryColor);
 
             HatchFillProperties polyFillProps = new HatchFillProperties(
-                FillStyle.Hatch, boundaryColor);
+                FillStyle.HS_FDIAGONAL, boundaryColor);
 
             // The dashed, hatched outline is the wind zone rectangle taken straight from the local
             // system points.
@@ -250,7 +250,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 LineStyle.Solid, 1, boundaryColor);
 
             polyFillProps = new HatchFillProperties(
-                FillStyle.Hatch, boundaryColor);
+                FillStyle.HS_FDIAGONAL, boundaryColor);
 
             polyProps.LineColor = boundaryColor;
             polyProps.PenStyle = PenStyle.Solid;
@@ -268,7 +268,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
             if (flatRoof != null)
             {
                 view.AddPoly(
-                    new Poly2(flatRoof.FlatRoofProps.OutsidePoly, AxisType.XZ),
+                    new Poly2(flatRoof.FlatRoofProps.OutsidePoly, AxisType.X_Z),
                     10,
                     Filled2DType.Poly,
                     polyProps,
@@ -285,7 +285,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                     if (surf.RoofSurface != null)
                     {
                         view.AddPoly(
-                            new Poly2(surf.RoofSurface, AxisType.XZ),
+                            new Poly2(surf.RoofSurface, AxisType.X_Z),
                             10,
                             Filled2DType.Poly,
                             polyProps,
