@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
                 Poly.Points.Clear();
 
-                return Result.Done;
+                return Result.Finished;
 			}
 
             Poly.Points.Clear();
@@ -127,9 +127,9 @@ namespace Torvolio.PlugIns.StairConstruction
 
                     Poly.Points.Clear();
 
-                    return Result.Done;
+                    return Result.Finished;
                 }
-                return Result.GoOn;
+                return Result.Processed;
             }
             else if (result == Result.Abort)
             {

@@ -146,7 +146,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 // afterwards so the next stair starts empty.
                 CreateStair();
                 this.Poly.Points.Clear();
-                return Result.Done;
+                return Result.FINISH;
             }
             else
             {
@@ -169,9 +169,9 @@ namespace Torvolio.PlugIns.StairConstruction
                 {
                     CreateStair();
                     this.Poly.Points.Clear();
-                    return Result.Done;
+                    return Result.FINISH;
                 }
-                else return Result.GoOn;
+                else return Result.OK;
             }
             else if (result == Tool.Result.Abort)
             {
@@ -211,7 +211,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 this.Poly.Points.Clear();
             }
 
-            return Result.GoOn;
+            return Result.OK;
         }
 
         #region Private Implementation

@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				// Without outlines there is nothing to preview or move, so every click is
 				// swallowed.
 				if (this.outlines == null)
-				    return Result.GoOn;
+				    return Result.Processing;
 
 				// First click in pick mode: it fixes the reference point and sets up the toggles,
 				// options and cursor; the move itself needs a second click.
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					this.cursor = new CursorBaseObject(this, this.objects, this.referencePoint);
 
 					UpdateAllViews(ViewUpdateReason.ReplaceCursor);
-					return Result.GoOn;
+					return Result.Processing;
 				}
 				else
 				{
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				    // move is applied and the tool ends.
 				    this.ApplyTranslation();
 				    UpdateAllViews(ViewUpdateReason.reasonAccu);
-					return Result.Done;
+					return Result.CalledEndToolAutomatically;
 				}
 			}
 			/// <summary>

@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				base.TransferPoint(point);
 
 				if (this.outlines == null)
-				    return Result.GoOn;
+				    return Result.Processing;
 
 				// First click in pick mode only sets the pivot; the rotation needs a second click.
 				if (this.referencePoint == null)
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 					this.cursor = new RotateBuildingCursor(this, this.objects, this.outlines, this.referencePoint);
 
 					UpdateAllViews(ViewUpdateReason.ReplaceCursor);
-					return Result.GoOn;
+					return Result.Processing;
 				}
 				else
 				{
@@ -171,7 +171,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				    // last mouse move.
 				    this.angle = CalculateAngle(point);
 				    this.ApplyRotation();
-				    return Result.Done;
+				    return Result.CalledEndToolAutomatically;
 				}
 			}
 			/// <summary>

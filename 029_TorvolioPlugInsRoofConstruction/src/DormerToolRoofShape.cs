@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
               // Finished even when no section element was found; the dormer is then neither
               // inserted nor disposed.
-              return Tool.Result.Done;
+              return Tool.Result.Finished;
             }
             finally
             {
@@ -178,10 +178,10 @@ namespace Torvolio.PlugIns.RoofConstruction
             // A cancelled dialog discards the dormer, and the tool still finishes.
             obj.Dispose();
           }
-          return Tool.Result.Done;
+          return Tool.Result.Finished;
         }
 
-        return Tool.Result.GoOn;
+        return Tool.Result.OK;
 
       }
       catch (Exception ex)
@@ -376,12 +376,12 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.UpdateAllViews(ViewUpdateReason.DrawCursor);
           }
         }
-        return Tool.Result.GoOn;
+        return Tool.Result.OK;
       }
       catch (Exception ex)
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Error);
-        return Tool.Result.GoOn;
+        return Tool.Result.OK;
       }
     }
 
@@ -407,7 +407,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       catch (Exception ex)
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Error);
-        return Tool.Result.GoOn;
+        return Tool.Result.OK;
       }
     }
 

@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				// The contour index is checked against the list bounds before it is used.
 				if (this.currentContour < 0 || this.outlineContours == null || this.currentContour >= this.outlineContours.Count)
-					return Tool.Result.GoOn;
+					return Tool.Result.Failed;
 
 				// An open contour needs at least three points to be closed into a roof outline;
 				// otherwise the tool fails.
@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					if (this.outlineContours[this.currentContour].PointCount > 2)
 						this.outlineContours[this.currentContour].Closed = true;
 					else
-						return Tool.Result.GoOn;
+						return Tool.Result.Failed;
 				}
 
 				this.outlineContours[this.currentContour].RemoveUnnecessaryPoints();
@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				Poly3 roofPoly = new Poly3(this.outlineContours[this.currentContour]);
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, roofPoly, this.properties);
 
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 
 			return res;

@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if(!aborted)
 			{
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			else
 				this.Poly.Points.Clear();
@@ -58,7 +58,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if(res == Torvolio.CyCore.Tools.Tool.Result.Done)
 			{
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 
 			return res;

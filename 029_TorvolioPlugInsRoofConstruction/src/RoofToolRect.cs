@@ -56,7 +56,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, roofPoly, properties);
 
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 
 			return res;

@@ -73,7 +73,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             else
             {
                 base.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, currentViewMap);
-                base.Document.ToolStack.Pop(Result.Abort);
+                base.Document.ToolStack.Pop(Result.DESCRIBED_CANCEL);
             }
         }
 
@@ -170,14 +170,14 @@ namespace Torvolio.PlugIns.RoofConstruction
                     }
                     // A cancelled dialog also returns SUCCESS; FAILURE only means NewDormer
                     // returned null.
-                    return Result.Done;
+                    return Result.SUCCESS;
                 }
-                return Result.GoOn;
+                return Result.FAILURE;
             }
             catch (Exception ex)
             {
                 Logging.Log(this, ex);
-                return Result.Abort;
+                return Result.CANCEL;
             }
         }
     }

@@ -227,16 +227,16 @@ namespace Torvolio.PlugIns.RoofConstruction
                         // result is still SUCCESS.
                         baseDormer.Dispose();
                     }
-                    return Tool.Result.Done;
+                    return Tool.Result.SUCCESS;
                 }
-                return Tool.Result.GoOn;
+                return Tool.Result.FAILURE;
             }
             catch (Exception ex)
             {
                 Logging.Log(this, ex);
                 // Any exception is logged and reported as CANCEL, so a failed transfer ends the
                 // tool instead of propagating.
-                return Tool.Result.Abort;
+                return Tool.Result.CANCEL;
             }
         }
 

@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				Points.Clear();
 				Count = 0;
 			}
-			return Result.Done;
+			return Result.Success;
 		}
 
 		public override BasePropertiesCollList Properties

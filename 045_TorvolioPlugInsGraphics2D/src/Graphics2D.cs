@@ -1233,7 +1233,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // true, so it is applied at once here and then popped with ABORT. Only the chooser
                 // path leaves the tool waiting on the stack for user input.
                 tool.LocalCreateCompleteContour();
-                activeView.Document.ToolStack.Pop(Tool.Result.Abort);
+                activeView.Document.ToolStack.Pop(Tool.Result.ABORT);
             }
         }
 

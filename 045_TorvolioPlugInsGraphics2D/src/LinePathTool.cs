@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // Points are cleared only after CreateLinePath has read them, so the next path
                 // starts empty.
                 this.Poly.Points.Clear();
-                return Tool.Result.GoOn;
+                return Tool.Result.None;
             }
             return result;
         }
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // Create Object
                 CreateLinePath();
                 this.Poly.Points.Clear();
-                result = Tool.Result.GoOn;
+                result = Tool.Result.None;
             }
             return result;
         }

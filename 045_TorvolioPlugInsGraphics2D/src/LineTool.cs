@@ -45,7 +45,7 @@ public class LineTool : ToolTwoPoints
 			CreateLine();
 			count = 0;
 		}
-		return Result.GoOn;
+		return Result.OK;
 	}
 
 	private void CreateLine()

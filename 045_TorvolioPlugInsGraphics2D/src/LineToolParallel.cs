@@ -47,7 +47,7 @@ namespace Torvolio.PlugIns.Graphics2D
       else if (this.count == 1)
         this.optionsControl = (ToolOptionsControl) new DistanceOptionsControl((Tool) this);
       // Continue is always returned, so this tool never ends itself through a click.
-      return Tool.Result.GoOn;
+      return Tool.Result.Continue;
     }
 
     public override void ModifyCursorOnReplace(IViewMapGeo viewMap)

@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.Graphics2D
       // The base result is ignored; every click inserts a point and continues.
       base.TransferPoint(point);
       this.InsertPoint();
-      return Tool.Result.GoOn;
+      return Tool.Result.Continue;
     }
 
     public override BasePropertiesCollList Properties

@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			{
 				InsertPoly();
 				Poly.Points.Clear();
-				return Result.GoOn;
+				return Result.Wait;
 			}
 			return result;
 		}
@@ -69,7 +69,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			{
 				InsertPoly();
 				Poly.Points.Clear();
-				result = Result.GoOn;
+				result = Result.Wait;
 			}
 			return result;
 		}

@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.Graphics2D
         // Points are cleared after inserting so the next click starts a fresh polyline rather than
         // extending the inserted one.
         this.Poly.Points.Clear();
-        return Tool.Result.GoOn;
+        return Tool.Result.Continue;
       }
       return result;
     }
@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.InsertParallelPoly();
         this.optionsControl = (ToolOptionsControl) null;
         this.Poly.Points.Clear();
-        result = Tool.Result.GoOn;
+        result = Tool.Result.Continue;
       }
       else if (this.Poly.PointCount == 1)
         this.optionsControl = (ToolOptionsControl) new DistanceOptionsControl((Tool) this);

@@ -48,7 +48,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				// is always returned, even after Completed, so the tool stays active.
 				Points.Clear();
 			}
-			return Result.GoOn;
+			return Result.Wait;
 		}
 
 		protected virtual BaseRect CreateBaseRect(bool viewSpecific, Vector3 p1, Vector3 p2, Vector3 p3, Vector3 p4, bool showUserMessage)

@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // Count is reset only after CreateTriangle has read the triangle, so collecting
                 // starts over.
                 base.Count = 0;
-                return Tool.Result.GoOn;
+                return Tool.Result.None;
             }
             return result;
         }
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // Create Object
                 CreateTriangle();
                 base.Count = 0;
-                result = Tool.Result.GoOn;
+                result = Tool.Result.None;
             }
             return result;
         }

@@ -84,7 +84,7 @@ namespace Torvolio.Plugins.Terrain
 			if (result == Result.Done)
 			{
 				ConstructEstate();
-				return Result.GoOn;
+				return Result.OK;
 			}
 			return result;
 		}
@@ -95,7 +95,7 @@ namespace Torvolio.Plugins.Terrain
 			if (result == Result.Done)
 			{
 				ConstructEstate();
-				return Result.GoOn;
+				return Result.OK;
 			}
 			return result;
 		}

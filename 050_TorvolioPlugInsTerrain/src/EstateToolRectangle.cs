@@ -70,7 +70,7 @@ namespace Torvolio.Plugins.Terrain
 			if (result == Result.Done)
 			{
 				ConstructRectEstate();
-				return Result.GoOn;
+				return Result.OK;
 			}
 			return result;
 		}
@@ -120,7 +120,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				ConstructRectEstate();
-				return Result.Done;
+				return Result.Completed;
 			}
 			return res;
 		}

@@ -119,7 +119,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				ConstructSplineEstate();
-				return Result.Done;
+				return Result.Completed;
 			}
 			return res;
 		}
@@ -140,7 +140,7 @@ namespace Torvolio.Plugins.Terrain
 			if (result == Result.Done)
 			{
 				ConstructSplineEstate();
-				return Result.GoOn;
+				return Result.OK;
 			}
 			return result;
 		}

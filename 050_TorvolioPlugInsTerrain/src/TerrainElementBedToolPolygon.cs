@@ -105,7 +105,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				CreateBed();
-				return Result.Done;
+				return Result.Finished;
 			}
 			return retVal;
 		}
@@ -141,7 +141,7 @@ namespace Torvolio.Plugins.Terrain
 				// The bed is created here, and the finished state is reported to the caller as
 				// NoAction.
 				CreateBed();
-				return Result.GoOn;
+				return Result.NoAction;
 			}
 			else
 			{

@@ -111,7 +111,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 InsertPoly();
-                return Tool.Result.Done;
+                return Tool.Result.Succeeded;
             }
 
             return result;
@@ -136,7 +136,7 @@ namespace Torvolio.Plugins.Terrain
             {
                 InsertPoly();
                 // After an insert triggered by a key, Failed is returned rather than Succeeded.
-                return Tool.Result.GoOn;
+                return Tool.Result.Failed;
             }
 
             return result;

@@ -104,7 +104,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 CreateRiverFromPoly();
-                return Result.Done;
+                return Result.Finish;
             }
 
             return result;
@@ -131,7 +131,7 @@ namespace Torvolio.Plugins.Terrain
                 CreateRiverFromPoly();
                 // The key that ended the path is consumed after the river is created, so it goes
                 // no further.
-                return Result.GoOn;
+                return Result.ConsumeEvent;
             }
 
             return result;

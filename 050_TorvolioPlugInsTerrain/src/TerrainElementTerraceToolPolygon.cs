@@ -64,7 +64,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 CreateTerraceForPoly();
-                return Result.Done;
+                return Result.Finish;
             }
 
             return result;
@@ -90,7 +90,7 @@ namespace Torvolio.Plugins.Terrain
             {
                 // The key that closed the outline is consumed after the terrace is created.
                 CreateTerraceForPoly();
-                return Result.GoOn;
+                return Result.ConsumeEvent;
             }
 
             return result;

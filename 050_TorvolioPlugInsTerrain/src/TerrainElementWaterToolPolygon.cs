@@ -61,7 +61,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 this.CreateTerrainElementWater();
-                return Result.Done;
+                return Result.Handled;
             }
             return result;
         }
@@ -74,7 +74,7 @@ namespace Torvolio.Plugins.Terrain
                 this.CreateTerrainElementWater();
                 // Returns Handling instead of Handled so the tool stays active for the next
                 // polygon.
-                return Result.GoOn;
+                return Result.Handling;
             }
             return result;
         }

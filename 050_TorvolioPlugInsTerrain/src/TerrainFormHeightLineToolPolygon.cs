@@ -76,7 +76,7 @@ namespace Torvolio.Plugins.Terrain
             if (result == Result.Done)
             {
                 PlaceHill();
-                return Result.GoOn;
+                return Result.Continue;
             }
             return result;
         }
@@ -88,7 +88,7 @@ namespace Torvolio.Plugins.Terrain
             if (result == Result.Done)
             {
                 PlaceHill();
-                return Result.GoOn;
+                return Result.Continue;
             }
             return result;
         }

@@ -79,7 +79,7 @@ namespace Torvolio.Plugins.Terrain
                 alt.Point.x = 0;
                 alt.Point.y = 0;
                 alt.Point.z = terrainHeightPoint.Props.Point.z;
-                tool = Result.Done;
+                tool = Result.Finished;
             }
             return tool;
         }

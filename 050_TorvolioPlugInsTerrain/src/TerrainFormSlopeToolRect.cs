@@ -48,7 +48,7 @@ namespace Torvolio.Plugins.Terrain
                 // A second corner equal to the first would give a zero-size rectangle, so the pick
                 // is asked for again.
                 if (point.NearEqual(Points[0]))
-                    return Result.GoOn;
+                    return Result.Retry;
             }
             else if (Points.Count == 2)
             {
@@ -64,7 +64,7 @@ namespace Torvolio.Plugins.Terrain
                 // A third point on the center would give a zero direction vector, which cannot be
                 // normalized.
                 if (point.NearEqual(center))
-                    return Result.GoOn;
+                    return Result.Retry;
             }
 
             Result res = base.TransferPoint(point);

@@ -97,7 +97,7 @@ internal class PlanChildRectangleTool : ToolRectangle
         this.document.InsertExclusively(planChild, this.StartViewMap, this.undoText);
       }
 
-      return Result.Done;
+      return Result.Completed;
     }
 
     // Before the last point, the base result is passed through unchanged.
@@ -204,7 +204,7 @@ internal class PlanChildResizeTool : ToolRectangle, ISnapableTool
     this.document.DocUndoManager.CloseEntry();
 
     // Every point completes the tool, since the first corner came from the constructor.
-    return Result.Done;
+    return Result.Completed;
   }
 
   /// <inheritdoc cref="ISnapableTool.SnapSource"/>

@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Tests
                 {
                     shown = ProgramWindow.AllControls(form).Count(c => c.GetType().Assembly == typeof(RoofConstruction).Assembly);
                     return ProgramWindow.Confirm(form);
-                }, () => Assert.Equal(Tool.Result.Done, ProgramWindow.Point(10, 8)));
+                }, () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(10, 8)));
             }
             finally
             {

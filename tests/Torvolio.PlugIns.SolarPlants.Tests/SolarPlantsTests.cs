@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 window.InvokeToolClickEvent(OnRoof);
                 window.InvokeToolClickEvent(OnRoofHow);
                 // a click beside the roof places nothing, and the tool goes on
-                Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(20, 20));
+                Assert.Equal(Tool.Result.Nothing, ProgramWindow.Point(20, 20));
                 Assert.Empty(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
                 Assert.Equal(Tool.Result.Done, ProgramWindow.Point(5, 1.5));
 
@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
             window.InvokeToolClickEvent(RoofCategory);
             window.InvokeToolClickEvent(InsertRoof);
             Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
-            ProgramWindow.Answering("OK", () => Assert.Equal(Tool.Result.Done, ProgramWindow.Point(10, 8)));
+            ProgramWindow.Answering("OK", () => Assert.Equal(Tool.Result.Finished, ProgramWindow.Point(10, 8)));
             return CyApp.ActiveDocument;
         }
 

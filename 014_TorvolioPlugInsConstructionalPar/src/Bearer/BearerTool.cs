@@ -164,7 +164,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
           StartPoint = point;
         }
       }
-      return CyCore.Tools.Tool.Result.GoOn;
+      return CyCore.Tools.Tool.Result.None;
     }
   }
 }

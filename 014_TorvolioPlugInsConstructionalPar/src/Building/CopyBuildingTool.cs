@@ -139,12 +139,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				optionsControl.FocusMe = false;
 				cursor = new CursorBaseObject(this, objectsToCopy, translationStart);
 				UpdateAllViews(ViewUpdateReason.InvalidateView);
-				return Result.GoOn;
+				return Result.eOk;
 			}
 			UpdateAllViews(ViewUpdateReason.eNone);
 			// The second click copies and ends the tool.
 			Copy();
-			return Result.Done;
+			return Result.eTerminateTool;
 		}
 
 		public override Result OnMouseMove(object sender, MouseEventArgs e, IViewMapGeo viewMap)

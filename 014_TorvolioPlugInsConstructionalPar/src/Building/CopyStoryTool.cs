@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 UpdateAllViews(ViewUpdateReason.InvalidateView);
                 cursor = new CursorBaseObject(this, objectsToCopy, startPoint);
                 UpdateAllViews(ViewUpdateReason.InvalidateView);
-                return Result.GoOn;
+                return Result.proceed;
             }
             else
             {

@@ -118,13 +118,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                         var value2 = value.AddedToPoint(Points[0].GetDistanceTo(Points[1]), vector);
                         // The new corner takes the z of point 3.
                         chooseRect.Points.Add(new Vector3(value2, Points[2].z));
-                        result = Result.GoOn;
+                        result = Result.rOK;
                         CollectHittedObjects();
                         var flag3 = hittedObjects.Count == 0;
                         if (flag3)
                         {
                             // An empty pick ends the tool at once, since there is nothing to move.
-                            result = Result.Done;
+                            result = Result.rFinish;
                         }
                     }
 
@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     if (flag6)
                     {
                         ApplyTranslation();
-                        result = Result.Done;
+                        result = Result.rFinish;
                     }
                 }
                 catch (BaseException)
@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             else
             {
-                result = Result.GoOn;
+                result = Result.rOK;
             }
 
             return result;

@@ -68,13 +68,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             // No contours means the constructor found no AEC foil, so there is nothing to mirror.
             if (this.boundingContours == null)
             {
-                return Result.GoOn;
+                return Result.Error;
             }
 
             // The axis needs two points; the first click only fixes StartPoint.
             if (this.Count <= 1)
             {
-                return Result.GoOn;
+                return Result.Error;
             }
 
             // baseAxis is the unit normal of the picked line and referencePoint its midpoint, e.g.
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 this.MirrorLocal();
             }
 
-            return Result.Done;
+            return Result.End;
         }
 
         public override void SetStatusbarText()

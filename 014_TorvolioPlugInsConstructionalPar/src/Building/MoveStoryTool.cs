@@ -88,12 +88,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 this.cursor = new CursorBaseObject(this, this.objects, this.startPoint);
 
                 this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
-                return Result.GoOn;
+                return Result.Error;
             }
 
             this.Move();
             this.UpdateAllViews(ViewUpdateReason.ObjectManipulation);
-            return Result.Done;
+            return Result.End;
         }
 
         public override Result OnMouseMove(object sender, System.Windows.Forms.MouseEventArgs e, IViewMapGeo viewMap)

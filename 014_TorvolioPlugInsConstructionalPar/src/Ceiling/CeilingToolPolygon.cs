@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
         Poly.RemoveDuplicates();
         Finish();
         Poly.Points.Clear();
-        return Result.GoOn;
+        return Result.OK;
       }
       return rslt;
     }
@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
       {
         Finish();
         Poly.Points.Clear();
-        return Result.GoOn;
+        return Result.OK;
       }
       return rslt;
     }

@@ -73,7 +73,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
         // corner.
         this.Points.Clear();
         this.Count = 0;
-        return Result.GoOn;
+        return Result.OK;
       }
       return rslt;
     }

@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
                     document.EnableAllViewMans(true);
             }
 
-            return Result.GoOn;
+            return Result.Ok;
         }
 
         public override void OnDeactivate(Result result)

@@ -267,7 +267,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         document.ToolStack.Push( ntp, true);
       }
 
-      return Result.GoOn;
+      return Result.OK;
     }
 
     public override void OnDeactivate(Result result)

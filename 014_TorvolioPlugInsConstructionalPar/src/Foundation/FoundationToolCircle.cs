@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         Count = 0;
       }
 
-      return Tool.Result.GoOn;
+      return Tool.Result.CONTINUE;
     }
   }
 }

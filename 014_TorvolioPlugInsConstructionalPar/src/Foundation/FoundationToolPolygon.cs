@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       {
         this.InsertFoundation();
         this.Poly.Points.Clear();
-        return Tool.Result.Done;
+        return Tool.Result.Success;
       }
       return result;
     }
@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         this.Poly.RemoveDuplicates();
         this.InsertFoundation();
         this.Poly.Points.Clear();
-        return Tool.Result.Done;
+        return Tool.Result.Success;
       }
       return result;
     }
@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       {
         this.InsertFoundation();
         this.Poly.Points.Clear();
-        return Tool.Result.Done;
+        return Tool.Result.Success;
       }
       return result;
     }

@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         this.Points.Clear();
         // The point count is reset together with the points so the next rectangle starts fresh.
         this.Count = 0;
-        return Tool.Result.Done;
+        return Tool.Result.Success;
       }
       return result;
     }

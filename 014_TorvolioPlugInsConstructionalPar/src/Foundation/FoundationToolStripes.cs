@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         }
       }
 
-      return Result.GoOn;
+      return Result.CONTINUE;
     }
 
     internal BStory Story

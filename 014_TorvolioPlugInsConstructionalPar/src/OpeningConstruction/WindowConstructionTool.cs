@@ -247,12 +247,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
             // instead of aborting.
             if (InsertionWall == null || !ValidPosition)
             {
-                return Result.Done;
+                return Result.Successful;
             }
             BaseWindowConstruction window = cursoringObject.Clone() as BaseWindowConstruction;
             if (window == null)
             {
-                return Result.GoOn;
+                return Result.Fail;
             }
 
             // View updates are suspended while the wall and its children change, and are
@@ -334,7 +334,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
                 if (changed)
                     document.EnableAllViewMans(true);
             }
-            return Result.Done;
+            return Result.Successful;
         }
 
         #endregion

@@ -166,7 +166,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             base.TransferPoint(point);
             if (this.InsertionWall == null || !base.ValidPosition)
             {
-                return Tool.Result.GoOn;
+                return Tool.Result.Continue;
             }
             // View managers are disabled during insertion. They are re-enabled only if this call
             // disabled them.
@@ -178,7 +178,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 BaseCutOut baseCutOut = this.CursoringObject.Clone() as BaseCutOut;
                 if (baseCutOut == null)
                 {
-                    return Tool.Result.GoOn;
+                    return Tool.Result.Error;
                 }
                 baseCutOut.SetInsertionParent(null);
                 // The wall is taken out of the view and put back after the child is added, so its
@@ -205,7 +205,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     this.document.EnableAllViewMans(true);
                 }
             }
-            return Tool.Result.GoOn;
+            return Tool.Result.Continue;
         }
     }
 }

@@ -217,7 +217,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // success.
             if (InsertionWall == null || !ValidPosition)
             {
-                return Result.Done;
+                return Result.Success;
             }
 
             // View managers are switched off during insertion and, in the finally block, switched
@@ -231,7 +231,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
                 if (door == null)
                 {
-                    return Result.GoOn;
+                    return Result.ErrorState;
                 }
 
                 door.SetInsertionParent(null);
@@ -282,7 +282,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 }
             }
 
-            return Result.Done;
+            return Result.Success;
         }
 
         #region ISnapableTool Members

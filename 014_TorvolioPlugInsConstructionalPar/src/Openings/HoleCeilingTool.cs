@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             UpdateAllViews(ViewUpdateReason.InvalidateView);
             if (insertionCeiling == null)
             {
-                return Result.Done;
+                return Result.Success;
             }
 
             bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
                 if (hole == null)
                 {
-                    return Result.GoOn;
+                    return Result.ErrorState;
                 }
 
                 hole.SetInsertionParent(null);
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 Logging.Log(this, x);
             }
             finally { if (viewManagersDisabled) document.EnableAllViewMans(true); }
-            return Result.Done;
+            return Result.Success;
         }
     }
 }

@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
             MessageBox.Show(Application.MDIWindow, ResourceHelper.GetString ("msgHoleWithoutInsertionObject"),
                ResourceHelper.GetString ("strHoleHowCircle"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-				return Tool.Result.GoOn;
+				return Tool.Result.None;
 			}
 
 			// The element is taken at every click, so the last point decides which element
@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					// circle pending.
 					Points.Clear();
 					Count = 0;
-					return Tool.Result.GoOn;
+					return Tool.Result.None;
 				}
 
             BaseCeiling ceiling = null;
@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             {// The circle is too small.
                Points.Clear ();
                Count = 0;
-               return Tool.Result.GoOn;
+               return Tool.Result.None;
             }
 
             Plane viewPlane = null;
@@ -188,10 +188,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				Points.Clear ();
 				Count = 0;
 
-				return Tool.Result.GoOn;
+				return Tool.Result.None;
 			}
 
-			return Tool.Result.GoOn;
+			return Tool.Result.None;
 		}
 
 		#endregion

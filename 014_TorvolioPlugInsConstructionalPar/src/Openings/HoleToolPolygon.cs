@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			return result;
 		}
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				MessageBox.Show(Application.MDIWindow, ResourceHelper.GetString("msgHoleWithoutInsertionObject"), 
 					ResourceHelper.GetString("strHoleHowPolygon"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			//tool is still running - collect points
 			this._insertionObject = this._originalInsertionObj;
@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			return result;
 		}
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			return result;
 		}
@@ -288,7 +288,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				MessageBox.Show(Application.MDIWindow, ResourceHelper.GetString("msgHoleWithoutInsertionObject"), 
 					ResourceHelper.GetString("strHoleHowRect"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			// Refreshed before every point, so the object under the latest click becomes the
 			// target.
@@ -305,7 +305,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					// rectangle starts empty.
 					Points.Clear();
 					Count = 0;
-					return Tool.Result.Done;
+					return Tool.Result.Finished;
 				}
 				//Ceiling or Wall
 				BaseCeiling ceiling = null;
@@ -342,7 +342,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				{
 					Points.Clear();
 					Count = 0;
-					return Tool.Result.Done;
+					return Tool.Result.Finished;
 				}
 				//project to xy plane
 				Plane viewPlane = null;
@@ -385,10 +385,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				}
 				Points.Clear();
 				Count = 0;
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			// Any point before completion also returns Finished.
-			return Tool.Result.Done;
+			return Tool.Result.Finished;
 		}
 		public BConstructionalElement CurrentInsertionObject
 		{

@@ -182,7 +182,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			base.TransferPoint(point);
 			if (this.InsertionWall == null || !this.ValidPosition)
 			{
-				return Tool.Result.Done;
+				return Tool.Result.Finished;
 			}
 			bool viewManich = document.DisableAllViewMans(ViewManEnableToggleFlags.None | ViewManEnableToggleFlags.None);
 			try
@@ -191,7 +191,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				BaseHole hole = this.cursoringObject.Clone() as BaseHole;
 				if (hole == null)
 				{
-					return Tool.Result.GoOn;
+					return Tool.Result.NotAppropriateTarget;
 				}
 				hole.SetInsertionParent(null);
 				// erase insertion parent from screen
@@ -216,7 +216,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					document.EnableAllViewMans(true);
 				}
 			}
-			return Torvolio.CyCore.Tools.Tool.Result.Done;
+			return Torvolio.CyCore.Tools.Tool.Result.Finished;
 		}
 	}
 }

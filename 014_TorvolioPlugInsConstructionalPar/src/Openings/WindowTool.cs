@@ -277,7 +277,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             
             if (win == null)
             {
-               return Result.GoOn;
+               return Result.invalidState;
             }
 
             // View updates are suspended while the window is inserted; they are re-enabled in the

@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		    {
 		    CreateRailing();
 		    
-		    return Result.Done;
+		    return Result.Success;
 		    }
 
 		return success;
@@ -198,9 +198,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		if( result == Result.Done && Poly.IsValid)
 		    { 
 		    CreateRailing();
-		    return Result.Done ;
+		    return Result.Success ;
 		    }
-		return Result.GoOn;
+		return Result.Transfer;
 		}
 
 	    /// <summary>
@@ -269,7 +269,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		// A received polyline ends the tool without further clicks.
 		if( resultingPoly != null )
 		    {
-		    return Result.Done;
+		    return Result.Success;
 		    }
 
 		return base.TransferObject();
@@ -331,7 +331,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		if( result == Result.Done )
 		    {
 		    CreateRailing();
-		    return Result.Done;
+		    return Result.Success;
 		    }
 		else if( e.KeyData == Keys.Escape )
 		    {

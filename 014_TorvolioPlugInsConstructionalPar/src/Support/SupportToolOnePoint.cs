@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			}
 
 			// Returns None so the tool stays active for placing further supports.
-			return Result.GoOn;
+			return Result.None;
 		}
 		#region CyUserTool and Tool virtual function implementation
 		/// <summary>

@@ -23,10 +23,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         protected override Tool.Result TransferPoint(Vector3 point)
         {
             if (CurrentWall == null)
-                return Tool.Result.Done;
+                return Tool.Result.Success;
             // The click is ignored while the undo manager holds a current entry.
             if (document.DocUndoManager.CurrentEntry != null)
-                return Tool.Result.GoOn;
+                return Tool.Result.NoAction;
 
             // View updates are off during the mirror. The finally block turns them back on only if
             // they were on before, and does so even when the mirror throws.
@@ -46,7 +46,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             }
 
-            return Tool.Result.Done;
+            return Tool.Result.Success;
         }
 
         protected override void CreateCursorLines3D(IViewMapGeo viewMap)

@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 }
             }
             // Always reports InProgress so the tool stays active for further walls.
-            return Result.GoOn;
+            return Result.InProgress;
         }
 
         public override BasePropertiesCollList Properties

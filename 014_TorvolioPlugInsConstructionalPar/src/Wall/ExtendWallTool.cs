@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             }
 
-            return Result.GoOn;
+            return Result.InProgress;
         }
 
         public override void SetStatusbarText()
@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if (base.TransferPoint(point) == Result.GoOn)
                 {
                     if (CurrentWall == null)
-                        return Result.GoOn;
+                        return Result.InProgress;
 
                     wall = CurrentWall;
 
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         if (wall.HasFixedIntersection(true))
                         {
                             wall = null;
-                            return Result.GoOn;
+                            return Result.InProgress;
                         }
 
                         startAtP1 = true;
@@ -170,7 +170,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         if (wall.HasFixedIntersection(false))
                         {
                             wall = null;
-                            return Result.GoOn;
+                            return Result.InProgress;
                         }
                         wallStartPoint = new Vector3(wall.CenterLine.p1);
                         wallPoint2 = perpPoint;
@@ -197,19 +197,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 }
                 // From now on snapping targets only start and end points of objects.
                 adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Vertex;
-                return Result.GoOn;
+                return Result.InProgress;
             }
             // Im Nachhinein neuer Endpunkt für die Wand
             if (document.DocUndoManager.CurrentEntry != null)	// to terminate the command
-                return Result.Done;
+                return Result.Complete;
 
             // A zero-length move is ignored and the tool keeps waiting.
             if (c != null && c.CurrentWallPoint1.NearEqual(c.CurrentWallPoint2))
-                return Result.GoOn;
+                return Result.InProgress;
 
             wallPoint2 = c != null ? c.CurrentWallPoint2 : null;
             DoExtendWall();
-            return Result.GoOn;
+            return Result.InProgress;
         }
 
         protected override void CreateCursorLines3D(IViewMapGeo viewMap)

@@ -97,13 +97,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						}
 						// The click is consumed whether the user confirmed or cancelled, so it
 						// never also selects the wall.
-						return Tool.Result.GoOn;
+						return Tool.Result.None;
 					}
 				}
 				if (wall1 == null)
 				{
 					wall1 = CurrentWall;
-					return Tool.Result.GoOn;
+					return Tool.Result.None;
 				}
 				else if (wall2 == null)
 				{
@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					{
 						MessageBox.Show(ResourceHelper.GetString("msgNoParallelFixedIntersections"), ResourceHelper.GetString("strWallFixedIntersection"),
 							MessageBoxButtons.OK, MessageBoxIcon.Error);
-						return Tool.Result.GoOn;
+						return Tool.Result.None;
 					}
 					wall2 = CurrentWall;
 				}
@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// While an undo entry is still open, the join is not attempted and Successful is
 				// returned; wall1 and wall2 stay selected for the next call.
 				if (document.DocUndoManager.CurrentEntry != null)
-					return Tool.Result.Done;
+					return Tool.Result.Successful;
 				bool enableViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.Undoable);
 				try
 				{
@@ -194,7 +194,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						document.EnableAllViewMans(true);
 				}
 			}
-			return Tool.Result.GoOn;
+			return Tool.Result.None;
 		}
 
 		public override void SetStatusbarText()

@@ -444,7 +444,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         protected override Result TransferPoint(Vector3 point)
         {
             base.TransferPoint(point);
-            return Result.GoOn;
+            return Result.TransferPointProcessed;
         }
         public override void OnActivate()
         {

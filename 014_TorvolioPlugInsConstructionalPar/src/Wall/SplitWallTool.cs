@@ -32,23 +32,23 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         {
             // A pick with no wall under the cursor is consumed without any change.
             if (CurrentWall == null)
-                return Result.GoOn;
+                return Result.TransferPointProcessed;
 
             // An undo entry that is already open refuses the split, because the split opens
             // entries of its own.
             if (document.DocUndoManager.CurrentEntry != null)
-                return Result.GoOn;
+                return Result.TransferPointError;
 
             // Walls with fixed intersections are not split; the cursor shows "No" over them.
             if (CurrentWall.HasFixedIntersection())
-                return Result.GoOn;
+                return Result.TransferPointProcessed;
 
             Vector3 perPoint = CurrentWall.CenterLine.PerpendicularPoint(point);
             // A split point at either end would give a zero-length wall, so such picks are
             // ignored.
             if (Util.NearZero(CurrentWall.CenterLine.p1.GetDistanceTo(perPoint))
             || Util.NearZero(CurrentWall.CenterLine.p2.GetDistanceTo(perPoint)))
-                return Result.GoOn;
+                return Result.TransferPointProcessed;
 
             bool oldEnableUndoMode = document.DisableAllViewMans(ViewManEnableToggleFlags.Interim);
             bool clip_state = AECManager.DisableClipping();
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             currentObject = null;
             CurrentWall = null;
             this.UpdateAllViews(CyCore.ViewUpdateReason.InvalidateView);
-            return Result.GoOn;
+            return Result.TransferPointProcessed;
         }
         protected override void CreateCursorLines3D(IViewMapGeo viewMap)
         {

@@ -127,12 +127,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         UpdateCursor();
                     }
                 }
-                return Tool.Result.GoOn;
+                return Tool.Result.CONTINUE;
             }
             // Once the trim wall has been picked, a click is refused while the undo manager still
             // has an open entry. Refusing here keeps this change from being folded into an entry
             // that is already open.
-            if(document.DocUndoManager.CurrentEntry != null) return Tool.Result.Abort;
+            if(document.DocUndoManager.CurrentEntry != null) return Tool.Result.ABORT;
             if(trimmingWall != null)
             {
                 // Only this wall's fixed intersection is checked on click. Finding one clears the
@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if(wallToTrim.HasFixedIntersection(trimmingWall))
                 {
                     trimmingWall = null;
-                    return Tool.Result.GoOn;
+                    return Tool.Result.CONTINUE;
                 }
                 // The undo entry records the wall before any geometry is touched, so that undo
                 // restores the old centre line and length. The entry is closed even if the lines
@@ -204,7 +204,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 }
             }
 
-            return Tool.Result.GoOn;
+            return Tool.Result.CONTINUE;
            }
 
         /// <summary>

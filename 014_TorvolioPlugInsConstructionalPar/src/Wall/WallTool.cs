@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             this.hm.ReadDefaults(new CyDialogDefaultsEventArgs(this.hm, false));
 			this.freezeInput = freezeInput;
 			this.intersectionMode = IntersectionMode.Never;
-			this.finishResult = Tool.Result.Done;
+			this.finishResult = Tool.Result.NORMAL_FINISH;
 			this.walls = new BaseWallList();
 			this.theWallSide = WallSideNumInput.None;
 			this.theCursorType = WallTool.CursorType.TwoPoints;
@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.freezeInput = freezeInput;
 			this.CreatePropertiesAndCursor(wallType);
 			this.intersectionMode = IntersectionMode.Never;
-			this.finishResult = Tool.Result.Done;
+			this.finishResult = Tool.Result.NORMAL_FINISH;
 			this.walls = new BaseWallList();
 			this.theWallSide = WallSideNumInput.None;
 			this.theCursorType = cursorType;
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // Numeric finishing opens only when the tool ends normally while a chain is still
             // open, meaning a start point has been set. ShowNumInput does nothing if no wall has
             // been placed yet.
-            if (numericRefinish && finishResult == Tool.Result.Done && Count == 1)
+            if (numericRefinish && finishResult == Tool.Result.NORMAL_FINISH && Count == 1)
             {
                 ShowNumInput();
             }
@@ -243,7 +243,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                         if (!CreateAndBindParallel(start))
                         {
                             count = 0;
-                            return Tool.Result.GoOn;
+                            return Tool.Result.DONT_CARE;
                         }
                     }
                     CreateCursor(false);
@@ -317,7 +317,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// reference line for the next wall.
 				this.inputDirection = null;
 			}
-			return Tool.Result.GoOn;
+			return Tool.Result.DONT_CARE;
 		}
 
         public override void ToggleInputMode()
@@ -412,7 +412,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// numeric finishing is on, opens the numeric input.
 			if (result == Tool.Result.Done)
 			{
-				return Tool.Result.GoOn;
+				return Tool.Result.DONT_CARE;
 			}
 			if (result == Tool.Result.GoOn && Count == 0)
 			{
@@ -460,7 +460,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			{
 				base.OnMouseUp(sender, e, viewMap, contextMenu);
 			}
-			return Tool.Result.GoOn;
+			return Tool.Result.DONT_CARE;
 		}
 
 		public override Tool.Result OnMouseDown(object sender, MouseEventArgs e, IViewMapGeo viewMap)
@@ -758,7 +758,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// from the document and the tool marked as finished for good.
 			if (this.theCursorType == WallTool.CursorType.TwoPointsSequenced && this.numericRefinish)
 			{
-				this.finishResult = Tool.Result.Done;
+				this.finishResult = Tool.Result.FINISHED_FOR_GOOD;
 				foreach (BaseWall baseWall in this.walls)
 				{
 					this.document.Remove(baseWall, Document.UndoMode.None);
@@ -775,7 +775,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// Closes a numeric input tool that is still on the tool stack on top of this one.
 			if (toolStack != null && toolStack.Peek() is NumInputWallTool)
 			{
-				toolStack.Pop(Tool.Result.Done);
+				toolStack.Pop(Tool.Result.NORMAL_FINISH);
 			}
 		}
 

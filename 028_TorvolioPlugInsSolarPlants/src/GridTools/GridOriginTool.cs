@@ -140,23 +140,23 @@ namespace GridTools
                 // Uses dirX and dirY unchanged, so only the origin moves.
                 ApplyGrid(position, dirX, dirY);
                 SolarPlants.UpdateSolarWidget(Application.ActiveDocument);
-                return Result.Done;
+                return Result.JobOverNoAbort;
             }
-            catch { return Result.Done; }
+            catch { return Result.JobOverNoAbort; }
         }
 
         private Result RotateGrid()
         {
             try
             {
-                Result result = Result.Done;
+                Result result = Result.JobOverNoAbort;
                 switch (step)
                 {
                     case 0:
                         step = 1;
                         UpdateFromCursor();
                         // None keeps the tool running for the second click.
-                        result = Result.GoOn;
+                        result = Result.None;
                         break;
 
                     case 1:
@@ -178,7 +178,7 @@ namespace GridTools
                         if (setPlaneDlg.ShowDialog() != System.Windows.Forms.DialogResult.OK)
                         {
                             step = 0;
-                            return Result.Done;
+                            return Result.JobOverNoAbort;
                         }
 
                         // Values within 0.001 of the computed angle count as unchanged. This keeps
@@ -217,7 +217,7 @@ namespace GridTools
                 SolarPlants.UpdateSolarWidget(Application.ActiveDocument);
                 return result;
             }
-            catch { return Result.Done; }
+            catch { return Result.JobOverNoAbort; }
         }
 
         protected override Result TransferPoint(Vector3 point)

@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
       {
         //try creating the hole
         if (this.CreateNewSolarHole())
-          return Tool.Result.Done;
+          return Tool.Result.Success;
         else
         {//nope, probably bad polygon
           // A rejected polygon is dropped completely, and Repeat keeps the tool running so the
@@ -67,15 +67,15 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
       {
         //try creating the hole
         if (this.CreateNewSolarHole())
-          return Tool.Result.Done;
+          return Tool.Result.Success;
         else
         {//nope, probably bad polygon
           this.Poly.Points.Clear();
-          return Tool.Result.GoOn;
+          return Tool.Result.Repeat;
         }
       }
 
-      return Result.GoOn;
+      return Result.Repeat;
     }
 
     public override void OnDataReceived(Result result)
@@ -109,11 +109,11 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
       {
         //try creating the hole
         if (this.CreateNewSolarHole())
-          return Tool.Result.Done;
+          return Tool.Result.Success;
         else
         {//nope, probably bad polygon
           this.Poly.Points.Clear();
-          return Tool.Result.GoOn;
+          return Tool.Result.Repeat;
         }
       }
 

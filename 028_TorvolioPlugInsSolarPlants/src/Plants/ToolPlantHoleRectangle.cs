@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
           // Count is reset along with Points so the base tool starts over at the first corner.
           this.Points.Clear();
           this.Count = 0;
-          return Result.GoOn;
+          return Result.Repeat;
         }
         
         // As in the polygon tool, an exception is logged and Success is still returned.
@@ -83,10 +83,10 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
           Logging.Log(this, ex);
         }
 
-        return Result.Done;
+        return Result.Success;
       }
 
-      return Result.GoOn;
+      return Result.Repeat;
     }
 
     public override void OnDataReceived(Result result)

@@ -179,13 +179,13 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             // The snapshot is not refreshed, so the removed hole stays listed in AreaHoles for
             // this tool's lifetime.
-            return Result.Done;
+            return Result.Success;
           }
 
         }
       }
 
-      return Result.GoOn;
+      return Result.Repeat;
     }
 
     #endregion

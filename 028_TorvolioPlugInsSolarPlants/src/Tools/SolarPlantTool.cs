@@ -531,7 +531,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
     {
       Result res = base.Finish(aborted);
       // An aborted tool always gives Discard, whatever the base returned.
-      return aborted ? Result.Abort : res;
+      return aborted ? Result.Discard : res;
     }
 
     protected override Result TransferPoint(Vector3 point)
@@ -539,11 +539,11 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
       base.TransferPoint(point);
 
       if (InsertionRoofCrease == null || !ValidPosition)
-        return Result.GoOn;
+        return Result.Nothing;
 
       BaseSolarPlant plant = cursoringObject as BaseSolarPlant;
       if (plant == null)
-        return Result.Abort;
+        return Result.Cancel;
 
       // Invalidation is held back during insertion; it is re-enabled only if this call turned it
       // off.
@@ -556,7 +556,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
         document.CheckBaseObjectLimit(typeof(BaseSolarPlant), true,
           (plant.PlantProps.CountX * plant.PlantProps.CountY));
 
-        if (plant.PlantProps.GetNumberOfModules() == 0) return Result.GoOn;
+        if (plant.PlantProps.GetNumberOfModules() == 0) return Result.Nothing;
 
         BaseRoofSolarPlantProperties brsProps = plant.ExtendedProps as BaseRoofSolarPlantProperties;
 
@@ -574,7 +574,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 
         if (newPlant == null)
         {
-          return Result.Abort;
+          return Result.Cancel;
         }
 
         // The clone gets no insertion parent and checks its crease, unlike the cursor object.

@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
           return Result.Done;
         }
       }
-      return Result.GoOn;
+      return Result.Nothing;
     }
 
     #region private methods

@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			base.TransferPoint(point);
 
 			if ((InsertionRoofCrease == null) || !ValidPosition)
-				return Result.GoOn;
+				return Result.Ok;
 
 			// View managers are paused during insertion and re-enabled in finally only if this
 			// call disabled them.
@@ -184,7 +184,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 					document.EnableAllViewMans(true);
 			}
 
-			return Result.GoOn;
+			return Result.Ok;
 		}
 		#endregion
 	}

@@ -117,10 +117,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
                     // by the else branch.
                     this.step = 1;
 
-                    return Result.GoOn;
+                    return Result.Ok;
                 }
                 else
-                    return Result.Abort;
+                    return Result.Cancel;
             }
             else
             {

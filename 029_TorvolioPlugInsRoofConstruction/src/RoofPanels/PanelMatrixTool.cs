@@ -340,11 +340,11 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             base.TransferPoint(point);
 
             if (InsertionRoofCrease == null || !ValidPosition)
-                return Result.GoOn;
+                return Result.Next;
 
             BaseSolarPanel panel = cursoringObject as BaseSolarPanel;
             if (panel == null)
-                return Result.Abort;
+                return Result.InternalError;
 
             // Redraws are held back during the batch insert. The finally block re-enables them
             // only if this call disabled them.
@@ -398,7 +398,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                             // Returning here still runs the finally block, so views are
                             // re-enabled.
                             if (clone == null)
-                                return Result.Abort;
+                                return Result.InternalError;
 
                             clone.SetInsertionParent(null);
                             clone.AutoValidateRoofCrease = true;
@@ -441,7 +441,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 if (enableViewMan)
                     document.EnableAllViewMans();
             }
-            return Result.GoOn;
+            return Result.Next;
         }
 
         public override void OnDeactivate(Result result)

@@ -194,7 +194,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                 var roofPanel = cursoringObject.Clone() as BaseSolarPanel;
                 if (roofPanel == null)
                 {
-                    return Result.Abort;
+                    return Result.CancelTransfer;
                 }
 
                 // The clone gets no insertion parent here; it is attached to the roof element

@@ -183,7 +183,7 @@ namespace RoofBarTools
             catch
             {
                 // Any exception ends the tool with Escape rather than leaving it half set up.
-                return Tool.Result.Abort;
+                return Tool.Result.Escape;
             }
         }
 

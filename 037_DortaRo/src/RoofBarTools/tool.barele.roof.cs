@@ -238,13 +238,13 @@ namespace RoofBarTools
                     return ResetTool();
                 }
 
-                return Result.GoOn;
+                return Result.CONTINUE;
             }
             catch
             {
                 // Any failure inside the insert path ends in ERROR without reset, so the current
                 // state stays.
-                return Result.Abort;
+                return Result.ERROR;
             }
         }
 
@@ -282,7 +282,7 @@ namespace RoofBarTools
             this.Referenceplane = null;
             this.RefEdge = null;
 
-            return Result.GoOn;
+            return Result.CONTINUE;
         }
     }
 }

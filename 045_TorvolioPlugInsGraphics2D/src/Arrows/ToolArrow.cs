@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 // arrow without leaving the tool.
                 count = 0;
             }
-            return Result.GoOn;
+            return Result.OK;
         }
 
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             Result keyDown = base.OnKeyDown(sender, e, viewMap);
             // A free point from the base handler counts as handled here and is not passed further
             // up.
-            if (keyDown == Result.Point) return Result.GoOn;
+            if (keyDown == Result.YesPointFree) return Result.OK;
             if (keyDown == Result.GoOn)
             {
                 // Once no point is pending, a handled key also closes the tool options window.
@@ -78,7 +78,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             // class, not on release here.
             if (e.Button == MouseButtons.Right)
                 base.OnMouseUp(sender, e, viewMap, contextMenu);
-            return Result.GoOn;
+            return Result.OK;
         }
 
         public override void OnPropertiesChanged(int caseID, DialogEventArgs e)

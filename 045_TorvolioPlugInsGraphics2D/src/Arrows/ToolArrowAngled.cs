@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 				this.Count = 0;
             }
 
-			return Result.GoOn;
+			return Result.OK;
         }
 
 		public override void OnPropertiesChanged(int caseID, Torvolio.PrilaZo.Windows.Forms.DialogEventArgs e)

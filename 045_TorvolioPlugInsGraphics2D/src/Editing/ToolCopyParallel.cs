@@ -103,15 +103,15 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         // Zero copies or no source object finish without an undo entry.
         if (this.sourceObject == null || this.options.NumberOfCopies == 0)
         {
-          return Result.Done;
+          return Result.DataReceivedAbortCurrActionAndFinish;
         }
 
         CreateObjectsOrPreview();
 
         // Go one step back, i.e. the last actual construction step
-        document.ToolStack.Pop(Result.Done);
+        document.ToolStack.Pop(Result.DataReceivedAbortCurrActionAndFinish);
 
-        return Result.Done;
+        return Result.DataReceivedAbortCurrActionAndFinish;
       }
 
       return ret;
@@ -132,12 +132,12 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
     public override Result OnMouseEnter(Object sender, EventArgs e, IViewMapGeo viewMap)
     {
-      return Result.GoOn;
+      return Result.ContinueInput;
     }
 
     public override Result OnMouseLeave(Object sender, EventArgs e, IViewMapGeo viewMap)
     {
-      return Result.GoOn;
+      return Result.ContinueInput;
     }
 
     /// <summary>
@@ -156,12 +156,12 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
       SetStatusbarText();
 
-      return Result.GoOn;
+      return Result.ContinueInput;
     }
 
     public override Result MouseDownResult()
     {
-      return Result.GoOn;
+      return Result.ContinueInput;
     }
 
     #endregion BaseTool

@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 			CursorSplitLines cur = cursor as CursorSplitLines;
 			if(cur == null)
-				return Result.Done;
+				return Result.Success;
 
 			// prepare the nearest line
 			cur.CurrentSegment = null;
@@ -125,10 +125,10 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			// Holding Shift keeps the tool open to mark more pieces; a plain click applies the
 			// split.
 			if ((Control.ModifierKeys & Keys.Shift) == Keys.Shift)
-				return Result.GoOn;
+				return Result.Continue;
 
 			PerformOperation();
-			return Result.Done;
+			return Result.Success;
 		}
 
 		public override void ModifyCursorOnReplace(IViewMapGeo viewMap)
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			{
 				CursorSplitLines loc = cursor as CursorSplitLines;
 				if (loc == null || loc.SegmentsToDel.Count == 0)
-					return Result.GoOn;
+					return Result.Ignore;
 				PerformOperation();
 			}
 			return result;

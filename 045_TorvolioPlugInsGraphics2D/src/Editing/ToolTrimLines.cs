@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
       var trimLinesCursor = cursor as CursorTrimLines;
       if (trimLinesCursor == null)
       {
-        return Result.Done;
+        return Result.DataReceivedAbortCurrActionAndFinish;
       }
 
       // The cutting edge is copied so later snaps that replace the cursor's line do not move the
@@ -136,18 +136,18 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
               resultingTrimResultState == TrimResultState.ClipAndExtend)
           {
             state++;
-            return Result.GoOn;
+            return Result.ContinueInput;
           }
           else if (resultingTrimResultState == TrimResultState.Extension)
           {
             FinishTool();
-            return Result.Done;
+            return Result.DataReceivedAbortCurrActionAndFinish;
           }
           else if (resultingTrimResultState == TrimResultState.NothingToDo)
           {
             // A touch exactly at an end point leaves nothing to change, so the tool finishes
             // without an undo entry.
-            return Result.Done;
+            return Result.DataReceivedAbortCurrActionAndFinish;
           }
         }
       }
@@ -157,11 +157,11 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
             resultingTrimResultState == TrimResultState.ClipAndExtend)
         {
           FinishTool();
-          return Result.Done;
+          return Result.DataReceivedAbortCurrActionAndFinish;
         }
       }
 
-      return Result.GoOn;
+      return Result.ContinueInput;
     }
 
     public override void ModifyCursorOnReplace(IViewMapGeo viewMap)

@@ -134,15 +134,15 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 			CursorTrimTwoLines cur = cursor as CursorTrimTwoLines;
 			if (cur == null)
-				return Result.GoOn;
+				return Result.Failure;
 
 			// targetLine is set only by PrepareTargetRepresentation, so a click before a target is
 			// chosen does nothing.
 			if (sourceObj == null || targetObj == null || targetLine == null)
-				return Result.GoOn;
+				return Result.Failure;
 
 			PerformOperation();
-			return Result.Done;
+			return Result.Success;
 		}
 
 		public override Result TransferObject()
@@ -150,14 +150,14 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			// Clipping needs a click to pick the kept side, so the tool keeps running; a pure
 			// extension has only one outcome and is applied at once.
 			if (trimResult == TrimResultState.Clipping || trimResult == TrimResultState.ClipAndExtend)
-				return Result.GoOn;
+				return Result.Continue;
 			if(trimResult == TrimResultState.Extension)
 			{
 				PerformOperation();
-				return Result.Done;
+				return Result.Success;
 			}
 			if(trimResult == TrimResultState.NothingToDo)
-				return Result.Done;
+				return Result.Success;
 
 			return base.TransferObject();
 		}

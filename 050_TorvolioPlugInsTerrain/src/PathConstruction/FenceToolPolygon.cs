@@ -184,7 +184,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         suppressSnapping = false;
         ToolConstraintStack.Clear();
-        return Result.Done;
+        return Result.Finished;
       }
       // Clear visu cursor
 
@@ -278,7 +278,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 // Use this to create new hardcopy once transferred 
                 CreateToolPoly2();
 
-                return Result.Done;
+                return Result.Finished;
             }
 
             // after the first point create the options control
@@ -296,7 +296,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       // One plane entry per transferred point.
       m_planes.Add(referencePlane);
 
-      return Result.GoOn;
+      return Result.InProgress;
 
     }
 
@@ -425,7 +425,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 // Use this to create new hardcopy once transferred 
                 CreateToolPoly2();
 
-                return Torvolio.CyCore.Tools.Tool.Result.Done;
+                return Torvolio.CyCore.Tools.Tool.Result.Finished;
             }
 
             // Cancelled via keyboard

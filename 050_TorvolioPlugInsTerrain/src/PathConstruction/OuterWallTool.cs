@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 this.Poly.Points.Clear();
                 base.suppressSnapping = false;
                 base.ToolConstraintStack.Clear();
-                return Result.Done;
+                return Result.Finished;
             }
             base.cursor.ClearCursor3D();
             return result;
@@ -148,14 +148,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             if ((result == Result.Done) && this.Poly.IsValid)
             {
                 this.insertWall();
-                return Result.Done;
+                return Result.Finished;
             }
             if ((this.Poly.PointCount > 1) && this.preSetProfile)
             {
                 this.CreateOptionsControl();
             }
             this.planes.Add(base.referencePlane);
-            return Result.GoOn;
+            return Result.FirstPointFinished;
         }
 
         /// <summary>
@@ -284,7 +284,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                     this.subdividePolygon();
                 }
                 this.insertWall();
-                return Result.Done;
+                return Result.Finished;
             }
             if (result == Result.Abort)
             {

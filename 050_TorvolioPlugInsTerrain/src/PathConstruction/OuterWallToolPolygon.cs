@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             if (result == Result.Done)
             {
                 this.insertEstate();
-                return Result.GoOn;
+                return Result.FirstPointFinished;
             }
             return result;
         }
@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             if (result == Result.Done)
             {
                 this.insertEstate();
-                return Result.GoOn;
+                return Result.FirstPointFinished;
             }
             return result;
         }

@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			{
 				CreateOuterWall();
 
-				return Result.Done;
+				return Result.Finished;
 			}
 
 			return result;
@@ -175,7 +175,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				CreateOuterWall();
 
 				// Unlike Finish, a polyline ended by a key reports Hold to the caller.
-				return Result.GoOn;
+				return Result.Hold;
 			}
 
 			return result;

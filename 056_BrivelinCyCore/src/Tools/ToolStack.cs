@@ -9,7 +9,7 @@ namespace Torvolio.CyCore.Tools
 {
 	/// <summary>
 	/// The running tools of a document. The top tool gets the views' mouse and key events; a tool
-	/// that answers other than GoOn is taken off the stack (a Done to a point only when the tool's
+	/// whose answer does not mean going on (see Kind) is taken off the stack (a done to a point only when the tool's
 	/// MouseDownResult agrees, see HandlePoint), and the tool under it gets the result
 	/// (a point or an object of a nested point-construction tool) and becomes active again. An
 	/// exclusive tool ends all running tools when it is pushed (not the tool pushed right before it to wait
@@ -102,7 +102,7 @@ namespace Torvolio.CyCore.Tools
 			if (next != null)
 			{
 				// An object chosen by a nested tool goes to the tool below it.
-				if (result == Tool.Result.Object)
+				if (Kind(result) == Tool.Result.Object)
 				{
 					next.ResultingObject = tool.ResultingObject;
 				}
@@ -110,12 +110,12 @@ namespace Torvolio.CyCore.Tools
 				next.OnDataReceived(result);
 				next.OnActivate();
 				// ... and the tool below takes it over.
-				if (result == Tool.Result.Object)
+				if (Kind(result) == Tool.Result.Object)
 				{
 					this.Handle(next.TransferObject());
 				}
 				// A point construction tool hands its point to the tool it was started from.
-				if (result == Tool.Result.Point && tool.CurrentPoint != null)
+				if (Kind(result) == Tool.Result.Point && tool.CurrentPoint != null)
 				{
 					next.CurrentTransferPoint = new Vector3(tool.CurrentPoint);
 					this.HandlePoint(next, next.TransferPoint());
@@ -149,11 +149,67 @@ namespace Torvolio.CyCore.Tools
 		}
 
 		/// <summary>
+		/// What an answer of a tool means to the stack: the tools answer under names of their own, each
+		/// meaning that the tool goes on, is done or aborted, or ends with an object or a point.
+		/// </summary>
+		public static Tool.Result Kind(Tool.Result result)
+		{
+			switch (result)
+			{
+				case Tool.Result.Processed: case Tool.Result.OK: case Tool.Result.None: case Tool.Result.eOk:
+				case Tool.Result.proceed: case Tool.Result.rOK: case Tool.Result.Error: case Tool.Result.Ok:
+				case Tool.Result.CONTINUE: case Tool.Result.Processing: case Tool.Result.Fail:
+				case Tool.Result.Continue: case Tool.Result.ErrorState: case Tool.Result.NotAppropriateTarget:
+				case Tool.Result.invalidState: case Tool.Result.Transfer: case Tool.Result.NoAction:
+				case Tool.Result.InProgress: case Tool.Result.TransferPointProcessed:
+				case Tool.Result.TransferPointError: case Tool.Result.Failed: case Tool.Result.DONT_CARE:
+				case Tool.Result.IsRunning: case Tool.Result.Invalid: case Tool.Result.Idle:
+				case Tool.Result.NoData: case Tool.Result.Repeat: case Tool.Result.Nothing: case Tool.Result.Next:
+				case Tool.Result.FAILURE: case Tool.Result.NotFinished: case Tool.Result.NOK:
+				case Tool.Result.redrawAllViews: case Tool.Result.Running: case Tool.Result.failure:
+				case Tool.Result.continueCall: case Tool.Result.ContinueInput: case Tool.Result.Ignore:
+				case Tool.Result.Failure: case Tool.Result.Wait: case Tool.Result.FirstPointFinished:
+				case Tool.Result.Hold: case Tool.Result.ConsumeEvent: case Tool.Result.Handling:
+				case Tool.Result.Retry: case Tool.Result.NotDone: case Tool.Result.Standard:
+				case Tool.Result.HadSideEffects: case Tool.Result.NOP: case Tool.Result.ProcessMouse:
+					return Tool.Result.GoOn;
+				case Tool.Result.Finished: case Tool.Result.FINISH: case Tool.Result.eTerminateTool:
+				case Tool.Result.rFinish: case Tool.Result.End: case Tool.Result.Finish: case Tool.Result.Success:
+				case Tool.Result.CalledEndToolAutomatically: case Tool.Result.Successful:
+				case Tool.Result.Completed: case Tool.Result.ok: case Tool.Result.Complete:
+				case Tool.Result.NORMAL_FINISH: case Tool.Result.FINISHED_FOR_GOOD: case Tool.Result.IsDone:
+				case Tool.Result.NextTool: case Tool.Result.DataReceived: case Tool.Result.JobOverNoAbort:
+				case Tool.Result.SUCCESS: case Tool.Result.FINISHED: case Tool.Result.success:
+				case Tool.Result.ThreeClicksAreClosed: case Tool.Result.completed: case Tool.Result.toolDone:
+				case Tool.Result.DataReceivedAbortCurrActionAndFinish: case Tool.Result.Succeeded:
+				case Tool.Result.Handled: case Tool.Result.Close: case Tool.Result.rDone:
+				case Tool.Result.SuccessFinished: case Tool.Result.DoneAccepted: case Tool.Result.ObjectTransferred:
+				case Tool.Result.Good:
+					return Tool.Result.Done;
+				case Tool.Result.DeleteLast: case Tool.Result.USER_ABORT: case Tool.Result.ERROR:
+				case Tool.Result.CANCEL: case Tool.Result.Cancel: case Tool.Result.ABORT:
+				case Tool.Result.JobOverWithHardAbort: case Tool.Result.Discard: case Tool.Result.InternalError:
+				case Tool.Result.CancelTransfer: case Tool.Result.Aborted: case Tool.Result.DESCRIBED_CANCEL:
+				case Tool.Result.error: case Tool.Result.cancel: case Tool.Result.Done_Ignoring:
+				case Tool.Result.canceled: case Tool.Result.ForcePop: case Tool.Result.Canceled:
+				case Tool.Result.Escape: case Tool.Result.CancelSilent: case Tool.Result.ReExecute:
+				case Tool.Result.AbortedWithReset: case Tool.Result.Reset:
+					return Tool.Result.Abort;
+				case Tool.Result.CHOOSE_FINISH: case Tool.Result.JobOverWithResult: case Tool.Result.DATA:
+				case Tool.Result.leaveObject: case Tool.Result.ObjectFound: case Tool.Result.ResultingObject:
+					return Tool.Result.Object;
+				case Tool.Result.NewOperation: case Tool.Result.YesPointFree:
+					return Tool.Result.Point;
+			}
+			return result;
+		}
+
+		/// <summary>
 		/// Takes the active tool off the stack when its answer ends it.
 		/// </summary>
 		private Tool.Result Handle(Tool.Result result)
 		{
-			if (result != Tool.Result.GoOn && !this.IsEmpty)
+			if (Kind(result) != Tool.Result.GoOn && !this.IsEmpty)
 			{
 				this.Pop(result);
 			}
@@ -170,7 +226,7 @@ namespace Torvolio.CyCore.Tools
 		public Tool.Result HandlePoint(Tool tool, Tool.Result result)
 		{
 			this.waiting = null;
-			if (result == Tool.Result.Done && tool != null && tool.MouseDownResult() == Tool.Result.GoOn)
+			if (Kind(result) == Tool.Result.Done && tool != null && Kind(tool.MouseDownResult()) == Tool.Result.GoOn)
 			{
 				return result;
 			}

@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       // The moved frame becomes the active plan child of its map.
       this.planChild.PlanViewMap.ActivePlanChild = this.planChild;
 
-      return Result.Done;
+      return Result.Completed;
     }
 
     /// <inheritdoc cref="ISnapableTool.SnapSource"/>

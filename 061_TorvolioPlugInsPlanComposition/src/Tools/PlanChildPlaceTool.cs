@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.PlanComposition.Tools
       this.document.InsertExclusively(o, this.StartViewMap, this.undoText);
       
       // A single point completes the tool.
-      return Result.Done;
+      return Result.Completed;
     }
 
     /// <inheritdoc cref="Tool.IsContextValid(IViewMapGeo)"/>

@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             if (!aborted)
             {
                 if (!PerformOperation()) return Result.GoOn;
-                return Result.Done;
+                return Result.Finish;
             }
 
             return result;
@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             {
                 var processed = resultingObject as BaseSolidConstruction;
                 if (processed == null)
-                    return Result.GoOn;
+                    return Result.None;
 
                 // First operand
                 if (firstOperand == null)
@@ -107,10 +107,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             if (NeedsOperand || AddsOperand)
             {
                 UpdateCursor();
-                return Result.GoOn;
+                return Result.None;
             }
-            if (!PerformOperation()) return Result.GoOn;
-            return Result.Done;
+            if (!PerformOperation()) return Result.None;
+            return Result.Finish;
         }
 
         /// <summary>
@@ -137,8 +137,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             Result result = base.OnKeyDown(sender, e, viewMap);
             if (result == Result.Done)
             {
-                if (!PerformOperation()) return Result.GoOn;
-                return Result.Done;
+                if (!PerformOperation()) return Result.None;
+                return Result.Finish;
             }
             return result;
         }

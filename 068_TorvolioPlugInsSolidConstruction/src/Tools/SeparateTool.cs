@@ -73,7 +73,7 @@ public class SeparateTool : ToolChooseObject {
         // While no operand has been found, every click keeps the tool waiting and reports side
         // effects only.
         if (NeedsOperand) {
-            return Result.GoOn;
+            return Result.HadSideEffects;
         } else {
             // The hover highlight is dropped before the operand is replaced by new objects.
             CurrentObject = null;
@@ -81,9 +81,9 @@ public class SeparateTool : ToolChooseObject {
             // A false return (unsupported tree or missing document) still reports side effects, so
             // the tool stays active rather than ending.
             if (dissolve ? DoDissolving(operand) : DoSeparation(operand)) {
-                return Result.Done;
+                return Result.ObjectTransferred;
             }
-            return Result.GoOn;
+            return Result.HadSideEffects;
         }
     }
 

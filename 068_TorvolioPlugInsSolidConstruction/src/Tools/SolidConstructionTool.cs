@@ -113,7 +113,7 @@ public class SolidConstructionTool : ToolOnePoint, IFileBasedTool {
         base.TransferPoint(point);
         // Without a solid cursor there is nothing to place, so the tool resets.
         if (cursor is not SolidCursor sCursor) {
-            return Result.Abort;
+            return Result.AbortedWithReset;
         }
 
         bool wasEnabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Geometric);
@@ -144,6 +144,6 @@ public class SolidConstructionTool : ToolOnePoint, IFileBasedTool {
                 document.EnableAllViewMans(true);
             }
         }
-        return Result.GoOn;
+        return Result.HadSideEffects;
     }
 }

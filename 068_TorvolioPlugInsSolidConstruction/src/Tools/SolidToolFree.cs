@@ -220,7 +220,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     verticalAn = 0;
     RestrictedLine = null;
     this.ToolConstraintStack.Clear();
-    return Result.Done;
+    return Result.Good;
    }
    cursor.ClearCursor3D();
    return toolResult;
@@ -278,7 +278,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     if (transferPointResult == Result.Done && Poly.IsValid)
     {
       CreateSolids();
-      return Result.Done;
+      return Result.Good;
     }
 
     if (this.Poly.PointCount > 1)
@@ -316,7 +316,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             if (showText.Finish)
             {
               CreateSolids();
-              return Result.Done;
+              return Result.Good;
             }
           }
         }
@@ -325,7 +325,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     }
     // Each accepted point adds its reference plane.
     this.planes.Add(this.referencePlane);
-    return Result.GoOn;
+    return Result.NOP;
   }
 
 
@@ -441,7 +441,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       // Splits the last leg before the solid is built from the points.
       if (SegmentLength > 0) CreateSegments();
       CreateSolids();
-      return Result.Done;
+      return Result.Good;
     }
 
     if (result == Result.Abort)

@@ -85,7 +85,7 @@ public class SolidToolOnePoint : ToolOnePoint {
     protected override Tool.Result TransferPoint(Vector3 point) {
         _ = base.TransferPoint(point);
         if (cursor is not SolidCursor sCursor) {
-            return Result.Abort;
+            return Result.AbortedWithReset;
         }
 
         IBounds solidBBox = sCursor.SolidElement.Solids.GetBounds();
@@ -118,7 +118,7 @@ public class SolidToolOnePoint : ToolOnePoint {
 
         document.Insert(clonedObject, foil, undoText);
 
-        return Result.GoOn;
+        return Result.HadSideEffects;
     }
 
     /// <summary>

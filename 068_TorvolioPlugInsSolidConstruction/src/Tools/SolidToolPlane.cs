@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (false == aborted)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
       }
 
       return result;
@@ -78,10 +78,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (3 == this.Poly.PointCount)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
       }
 
-      return Torvolio.CyCore.Tools.Tool.Result.GoOn;
+      return Torvolio.CyCore.Tools.Tool.Result.ProcessMouse;
     }
 
     public override void OnDataReceived (Torvolio.CyCore.Tools.Tool.Result result)
@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     {
       // A received plane finishes the tool without asking for an object.
       if (null != this.cuttingPlane)
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
 
       return base.TransferObject ();
     }
@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (Torvolio.CyCore.Tools.Tool.Result.Done == toolResult)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
       }
 
       return toolResult;

@@ -66,7 +66,7 @@ public class SolidToolPolygon : ToolPolygon {
         // own result.
         if (!aborted) {
             CreateElement();
-            return Result.Done;
+            return Result.ObjectTransferred;
         }
         return res;
     }
@@ -86,10 +86,10 @@ public class SolidToolPolygon : ToolPolygon {
             // A closed but invalid polygon is neither built nor ended.
             if (Poly.IsValid) {
                 CreateElement();
-                return Result.Done;
+                return Result.ObjectTransferred;
             }
         }
-        return Result.GoOn;
+        return Result.HadSideEffects;
     }
 
     /// <summary>
@@ -122,7 +122,7 @@ public class SolidToolPolygon : ToolPolygon {
     public override Result TransferObject() {
         // A polygon received as data counts as already transferred, so it is not picked again.
         if (inputPoly != null) {
-            return Result.Done;
+            return Result.ObjectTransferred;
         } else {
             return base.TransferObject();
         }
@@ -135,7 +135,7 @@ public class SolidToolPolygon : ToolPolygon {
         Result res = base.OnKeyDown(sender, e, viewMap);
         if (res == Result.Done) {
             CreateElement();
-            return Result.Done;
+            return Result.ObjectTransferred;
         } else {
             return res;
         }

@@ -146,11 +146,11 @@ public class SolidToolRectangle : ToolRectangle {
 
                 document.Insert(element, foil, undoText);
 
-                return Result.Done;
+                return Result.ObjectTransferred;
             }
         }
 
-        return Result.GoOn;
+        return Result.HadSideEffects;
     }
 
     /// <summary>

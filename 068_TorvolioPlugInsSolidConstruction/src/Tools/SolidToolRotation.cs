@@ -63,10 +63,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (Tool.Result.Done == base.TransferPoint (point))
       {
         this.Create ();
-        return Tool.Result.Done;
+        return Tool.Result.Finished;
       }
 
-      return Tool.Result.GoOn;
+      return Tool.Result.ProcessMouse;
     }
 
     public override void OnDataReceived (Tool.Result result)

@@ -32,10 +32,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       {
         SolidToolSplit3D.PlaneSplitOperation (
           this.subject, this.ChosenPlane, this.undoText);
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
       }
 
-      return Torvolio.CyCore.Tools.Tool.Result.GoOn;
+      return Torvolio.CyCore.Tools.Tool.Result.ProcessMouse;
     }
 
     public override void OnDataReceived (Torvolio.CyCore.Tools.Tool.Result result)

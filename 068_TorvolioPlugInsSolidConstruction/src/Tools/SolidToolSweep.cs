@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (false == aborted)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
       }
 
       return result;
@@ -119,16 +119,16 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (Torvolio.CyCore.Tools.Tool.Result.Done == result && this.Poly.IsValid)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
       }
 
-      return Torvolio.CyCore.Tools.Tool.Result.GoOn;
+      return Torvolio.CyCore.Tools.Tool.Result.ProcessMouse;
     }
 
     public override Torvolio.CyCore.Tools.Tool.Result TransferObject ()
     {
       if (null != this.pathMarkerResult)
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
 
       return base.TransferObject ();
     }
@@ -153,7 +153,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       if (Torvolio.CyCore.Tools.Tool.Result.Done == toolResult)
       {
         this.Create ();
-        return Torvolio.CyCore.Tools.Tool.Result.Done;
+        return Torvolio.CyCore.Tools.Tool.Result.Finished;
       }
 
       return toolResult;

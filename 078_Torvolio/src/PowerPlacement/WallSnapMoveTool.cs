@@ -42,7 +42,7 @@ namespace PowerPlacement
 				Finish(true);
 				if (!doc.ToolStack.IsEmpty)
 				{
-					doc.ToolStack.Pop(Tool.Result.Abort);
+					doc.ToolStack.Pop(Tool.Result.Cancel);
 				}
 				return;
 			}

@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 // If the cut fails, the drawn points are cleared and the tool stays active so the
                 // user can draw again. NextTool is returned only after a change was applied.
                 if (TryAreaChange())
-                    return Result.Done;
+                    return Result.NextTool;
                 else
                 {
                     Poly.Points.Clear();
@@ -62,7 +62,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             if (base.TransferPoint(point) == Result.Done && Poly.IsValid)
             {
                 if (TryAreaChange())
-                    return Result.Done;
+                    return Result.NextTool;
                 else
                 {
                     Poly.Points.Clear();
@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             if (res == Result.Done)
             {
                 if (TryAreaChange())
-                    return Result.Done;
+                    return Result.NextTool;
                 else
                 {
                     Poly.Points.Clear();

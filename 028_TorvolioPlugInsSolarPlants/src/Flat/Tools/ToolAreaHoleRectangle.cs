@@ -81,7 +81,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 }
                 // If the update throws, the exception is logged and the tool still reports
                 // NextTool.
-                return Result.Done;
+                return Result.NextTool;
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);

@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             if (!aborted)
             {
                 CreateObject();
-                return Result.Done;
+                return Result.NextTool;
             }
             return res;
         }
@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             if (base.TransferPoint(point) == Result.Done && Poly.IsValid)
             {
                 CreateObject();
-                return Result.Done;
+                return Result.NextTool;
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);
@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // Once a polygon has been taken over, the object transfer is complete and the base
             // handling is skipped.
             if (mPoly != null)
-                return Result.Done;
+                return Result.NextTool;
             return base.TransferObject();
         }
 
@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             if (res == Result.Done)
             {
                 CreateObject();
-                return Result.Done;
+                return Result.NextTool;
             }
             return res;
         }

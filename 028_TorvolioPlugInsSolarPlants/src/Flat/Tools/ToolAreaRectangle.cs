@@ -64,7 +64,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 SolarAreaProperties areaProps = mProperties.GetTypedObject(typeof(SolarAreaProperties))
                     as SolarAreaProperties;
                 if (areaProps == null)
-                    return Result.GoOn;
+                    return Result.Invalid;
 
                 // When no plane has been picked, the rectangle lies in the XY plane.
                 if (mReferencePlane == null)
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 BaseSolarArea obj = new BaseSolarArea(document, mProperties);
                 obj.Transformation.MoveTo(c);
                 document.Insert(obj, foil, undoText);
-                return Result.Done;
+                return Result.NextTool;
             }
             else if (Count == 1)
                 optionsControl = new DistanceOptionsControl(this);

@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                     // was set above.
                     resultingObject = roofConstraint.InsertionRoofCreaseSurface;
 
-                    return Result.Object;
+                    return Result.JobOverWithResult;
                 }
             }
 
@@ -113,12 +113,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                         {
                             chosenPlane = new Plane(info[i].SnapPlane);
                             if (onlyHorizontal && !chosenPlane.Normal.NearEqual(Vector3.unitZ))
-                                return Result.GoOn;
+                                return Result.None;
 
                             // Tag carries the clicked point projected onto the plane.
                             chosenPlane.Tag = chosenPlane.Project(currentPoint);
                             base.ResultingObject = chosenPlane;
-                            return Result.Object;
+                            return Result.JobOverWithResult;
                         }
                     }
                 }
@@ -133,10 +133,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                     if (chosenPlane != null && chosenPlane.Normal.NearEqual(Vector3.unitZ))
                     {
                         base.ResultingObject = chosenPlane;
-                        return Result.Object;
+                        return Result.JobOverWithResult;
                     }
                     else
-                        return Result.GoOn;
+                        return Result.None;
                 }
                 // alle andere FÃ¤lle
                 else
@@ -149,7 +149,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                         chosenPlane.Tag = chosenPlane.Project(currentPoint);
                     }
                     base.ResultingObject = chosenPlane;
-                    return Result.Object;
+                    return Result.JobOverWithResult;
                 }
             }
             // dieser Sonderfall kÃ¶nnte bei falschen Constraintsets auf 2D auftreten
@@ -158,10 +158,10 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 chosenPlane = new Plane((currentViewMap as ViewMap2D).ViewMan2D.ViewPlane);
                 chosenPlane.Tag = chosenPlane.Project(currentPoint);
                 base.ResultingObject = chosenPlane;
-                return Result.Object;
+                return Result.JobOverWithResult;
             }
             // Reached only in a 3D view when no snap entry has a plane.
-            return Result.GoOn;
+            return Result.None;
         }
 
         public Plane ChosenPlane => chosenPlane;

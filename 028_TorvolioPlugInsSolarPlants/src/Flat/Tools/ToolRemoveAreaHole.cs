@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // Picking only counts in a 2D view and only when the cursor has settled on a hole
             // polygon.
             if (!(currentViewMap is ViewMap2D) || currentPoly == null)
-                return Result.GoOn;
+                return Result.Idle;
 
             var key = Guid.Empty;
             // The owning area is found by searching the snapshot, so a polygon missing from it
@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 area = document.FindBaseObjectByGuid(key) as BaseSolarArea;
 
             if (area == null)
-                return Result.GoOn;
+                return Result.Idle;
 
             var contourIndex = -1;
             // Starts at 1 because contour 0 is the outer boundary; only holes may be removed.
@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 }
 
             if (contourIndex < 0)
-                return Result.GoOn;
+                return Result.Idle;
 
             // The returned flag is handed back to FinalizeUpdate so nested update brackets finish
             // correctly even when Rebuild throws.
@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 area.Props.Contour.Contours.RemoveAt(contourIndex);
                 area.Rebuild(true);
 
-                return Result.Done;
+                return Result.DataReceived;
             }
             finally
             {

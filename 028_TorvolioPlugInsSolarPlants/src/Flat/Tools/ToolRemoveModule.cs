@@ -50,7 +50,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // Clicking does nothing unless the last cursor move left an area and a valid grid
             // field under the cursor.
             if (area == null || !gridIndex.IsValid) 
-                return Result.GoOn;
+                return Result.Idle;
 
             var wasInitialized = area.InitializeUpdate();
             try
@@ -69,7 +69,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
                 area.FinalizeUpdate(wasInitialized);
             }
 
-            return Result.GoOn;
+            return Result.Idle;
         }
 
         private void cursorModifyObject()

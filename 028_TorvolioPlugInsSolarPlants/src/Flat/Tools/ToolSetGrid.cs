@@ -90,7 +90,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             // Until an area has been picked there is no plane to place the grid on, so the point
             // is rejected.
             if (referencePlane == null || referenceArea == null)
-                return Result.GoOn;
+                return Result.NoData;
 
             var wasInitialized = referenceArea.InitializeUpdate();
             try
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             }
 
             // DataReceived is returned even after a logged failure.
-            return Result.Done;
+            return Result.DataReceived;
         }
 
         public override void OnDataReceived(Result result)

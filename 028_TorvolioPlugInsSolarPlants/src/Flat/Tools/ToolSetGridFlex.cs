@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
                 // The dialog is shown even when referencePlane is null, as long as an area exists.
                 if (referenceArea != null && referenceArea.ShowDialog() != DialogResult.OK)
-                    return Result.Abort;
+                    return Result.JobOverWithHardAbort;
             }
             catch { }
 

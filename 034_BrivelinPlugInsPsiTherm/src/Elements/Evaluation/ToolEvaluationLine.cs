@@ -104,7 +104,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					// sample, so the tool keeps waiting.
 					if (detail == null)
 					{
-						return Result.GoOn;
+						return Result.NotFinished;
 					}
 
 					Vector2 p1 = new Vector2(Poly.Points[0]);
@@ -121,7 +121,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					if (!this.currentViewMap.Equals(this.startViewMap))
 					{
 						Poly.Points.Clear();
-						return Result.Done;
+						return Result.Finished;
 					}
 
 					Torvolio.CyCore.BFoil foil = this.startViewMap.ViewFoil;
@@ -129,7 +129,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 					if (detail == null)
 					{
-						return Result.GoOn;
+						return Result.NotFinished;
 					}
 
 					// Numbering follows the count of existing lines on the foil, for example two
@@ -164,14 +164,14 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					}
 					// Clearing the points lets the tool start the next line from scratch.
 					Poly.Points.Clear();
-					retVal = Result.Done;
+					retVal = Result.Finished;
 				}
 				return retVal;
 			}
 			catch (Exception exception)
 			{
 				Torvolio.PrilaZo.Logging.Log(this, exception.StackTrace, LoggingType.Error);
-				return Result.GoOn;
+				return Result.Error;
 			}
 		}
 

@@ -134,7 +134,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			catch (Exception ex)
 			{
 				Logging.Log(this, ex.StackTrace, LoggingType.Error);
-				return Tool.Result.GoOn;
+				return Tool.Result.NOK;
 			}
 		}
 
@@ -276,7 +276,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			if (result == Tool.Result.Done)
 			{
 				this.ApplyMaterial();
-				result2 = Tool.Result.Done;
+				result2 = Tool.Result.FINISHED;
 			}
 			else
 			{

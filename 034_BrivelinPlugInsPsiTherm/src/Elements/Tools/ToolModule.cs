@@ -72,7 +72,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 // The dialog is modal; its OnTransform events update the cursor live, and
                 // cancelling inserts nothing.
                 if (dlg.ShowDialog() != DialogResult.OK)
-                    return Result.Abort;
+                    return Result.cancel;
 
                 #region apply rotation and translation
 
@@ -125,7 +125,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             catch { }
             finally { if (b) document.EnableAllViewMans(true); }
 
-            return Result.GoOn;
+            return Result.redrawAllViews;
         }
 
         #region apply rotation in form

@@ -142,7 +142,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             // Only graphics views are handled; any other view just gets a redraw and the point is
             // not passed to the base tool.
             if (!(this.startViewMap.ViewMan is ViewManGraphics))
-                return Tool.Result.GoOn;
+                return Tool.Result.redrawAllViews;
             Tool.Result result = base.TransferPoint(point);
             try
             {
@@ -154,7 +154,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 {
                     m_chooseRect.Points.Clear();
                     m_chooseRect.Points.AddRange(this.Points);
-                    result = Result.GoOn;
+                    result = Result.redrawAllViews;
                     FetchHitObjects();
                     if (m_hittedEdges.Count == 0)
                     {
@@ -179,7 +179,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                 if (Count == 3)
                 {
                     DoTransform();
-                    result = Result.GoOn;
+                    result = Result.redrawAllViews;
                     Reset();// Remove highlighting for selected stuff
                 }
             }

@@ -624,7 +624,7 @@ namespace FenviVan.MelvaTix.Tools
         public override Tool.Result OnMouseLeave(object sender, EventArgs e, IViewMapGeo viewMap)
         {
 
-            return Tool.Result.GoOn;
+            return Tool.Result.CONTINUE;
         }
 
         public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
@@ -650,7 +650,7 @@ namespace FenviVan.MelvaTix.Tools
            // Post data to parent 
            this.ResultingObject = this;
 
-           return Tool.Result.Object;
+           return Tool.Result.DATA;
        }
        #endregion  
         

@@ -78,7 +78,7 @@ namespace FenviVan.MelvaTix.Tools
                 }
                
             }
-            return Tool.Result.GoOn;
+            return Tool.Result.CONTINUE;
 
 
         }

@@ -603,7 +603,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
         public override void Menu_CancelClick(object sender, EventArgs e)
         {
             this.UpdateAllViews(ViewUpdateReason.ClearCursor);
-            base.document.ToolStack.Pop(Result.Abort);
+            base.document.ToolStack.Pop(Result.Cancel);
         }
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
@@ -611,7 +611,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             // Escape completes the tool whatever the base handler returned.
             if (e.KeyCode == Keys.Escape)
             {
-                return Result.Done;
+                return Result.Complete;
             }
             // Placement keys are handled only once at least one point has been placed.
             if (this.Count > 0 && base.Count >= 1 && this.ChangeCursorStyle(e.KeyCode))

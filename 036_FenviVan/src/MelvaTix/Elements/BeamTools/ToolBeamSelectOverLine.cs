@@ -199,7 +199,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         }
         public override void Menu_ExitClick( object sender, System.EventArgs e ) {
             base.Menu_ExitClick( sender, e );
-            document.ToolStack.Pop( Tool.Result.Abort );
+            document.ToolStack.Pop( Tool.Result.Done_Ignoring );
         }
         public override void SetStatusbarText() {
             base.SetStatusbarText();

@@ -71,18 +71,18 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					if (obj is AECElement) {
 						Triangle3List tri =  CursorMulti3D.SurfaceUnderCursor(this, point);
 						// No surface under the cursor means the click selects nothing.
-						if (tri == null) return Result.GoOn;
+						if (tri == null) return Result.Running;
 						rayPN.Point.Tag = tri;
 						rayPN.Tag = obj;
 						(beam.Bough.Tag as Vector3).Tag = rayPN;
 					}
 					else if (!(obj is Line3)) {
-						return Result.GoOn;
+						return Result.Running;
 					}
 				}
 				AddSelectedObject(ShiftSelectionActive, beam);
 			}
-			return Result.GoOn;
+			return Result.Running;
 		}
 		
 		/// <summary>

@@ -138,7 +138,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				PlanePN rayPN = SnapPlanePN(out obj);
 				
 				// Nothing under the cursor: the click is ignored and the tool keeps running.
-				if (rayPN == null) return Result.GoOn;
+				if (rayPN == null) return Result.Running;
 					
 				if (obj is Line3) {
 					Line3 l = obj as Line3;
@@ -170,7 +170,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					AddSelectedPlane(ShiftSelectionActive, rayPN, l);
 				}
 			}
-			return Result.GoOn;
+			return Result.Running;
 		}
 		
 		protected Result AddSelectedPlane(bool multiSelect, PlanePN pln, Line3 l3)
@@ -213,7 +213,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			FireOnSelectedObject(this, new ToolEventSenderArgs(pln));
 			
 			this.DrawTarget();
-			return Result.GoOn;
+			return Result.Running;
 		}
 	}
 }

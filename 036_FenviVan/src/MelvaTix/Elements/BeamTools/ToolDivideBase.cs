@@ -783,12 +783,12 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                     ResetTool();
                 }
 
-                return Result.Done;
+                return Result.success;
             }
             catch (Exception ex)
             {
                 Logging.Log(this, ex.StackTrace, LoggingType.Error);
-                return Result.GoOn;
+                return Result.failure;
             }
         }
 

@@ -205,7 +205,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				}
 				#endregion
 
-				return Tool.Result.Done;
+				return Tool.Result.success;
 			}
 			catch (Exception ex)
 			{
@@ -213,7 +213,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			}
 
 			// Only an exception yields error; every handled click returns success.
-			return Tool.Result.Abort;
+			return Tool.Result.error;
 		}
 	}
 }

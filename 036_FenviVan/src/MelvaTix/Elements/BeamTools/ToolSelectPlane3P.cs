@@ -85,7 +85,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
         public override void Menu_ExitClick( object sender, System.EventArgs e ) {
             base.Menu_ExitClick( sender, e );
             // Exit pops this tool as Done_Ignoring, so the owner does not take inputPlane.
-            document.ToolStack.Pop( Tool.Result.Abort );
+            document.ToolStack.Pop( Tool.Result.Done_Ignoring );
         }
 
         //Zeichnet die Dreiecke bzw die Ebene

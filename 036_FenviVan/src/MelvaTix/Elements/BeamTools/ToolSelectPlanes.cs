@@ -63,7 +63,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			else if (e.KeyCode == Keys.ShiftKey && !_singleSelection)
 			{
 				ShiftSelectionActive = true;
-				return Tool.Result.Done;
+				return Tool.Result.success;
 			}
 
 			return base.OnKeyDown(sender, e, viewMap);
@@ -86,13 +86,13 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				InitContextMenu();
 			}
 
-			return Tool.Result.Done;
+			return Tool.Result.success;
 		}
 
 		public override void Menu_ExitClick(object sender, System.EventArgs e)
 		{
 			base.Menu_ExitClick(sender, e);
-			document.ToolStack.Pop(Tool.Result.Abort);
+			document.ToolStack.Pop(Tool.Result.canceled);
 		}
 
 		protected Tool.Result AddSelectedObject(bool multiSelect, PlanePN pln)
@@ -148,7 +148,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 			FireOnSelectedObject(this, new ToolEventSenderArgs(pln));
 
 			AdaptToCursorBeamSelect();
-			return Tool.Result.Done;
+			return Tool.Result.success;
 		}
 
 		private void AdaptToCursorBeamSelect()
@@ -186,7 +186,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				PlanePN plPN = SnapPlanePN(out snappedObject);
 				if (plPN == null)
 				{
-					return Tool.Result.Done;
+					return Tool.Result.success;
 				}
 
 				// An edge or a guide has no surface, so triangles are built from the line, the
@@ -209,12 +209,12 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 					// A click on an element with no surface under the cursor is ignored and
 					// nothing is selected.
 					if (thisSurface == null) 
-						return Tool.Result.Done;
+						return Tool.Result.success;
 					plPN.Point.Tag = thisSurface;
 				}
 				else
                 {
-					return Tool.Result.Done;
+					return Tool.Result.success;
                 }
 
 				plPN.Tag = snappedObject;
@@ -225,7 +225,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
 				Logging.Log(this, ex.StackTrace, LoggingType.Error);
 			}
 
-			return Tool.Result.Done;
+			return Tool.Result.success;
 		}
 		
 		public override void OnDeactivate(Tool.Result result)

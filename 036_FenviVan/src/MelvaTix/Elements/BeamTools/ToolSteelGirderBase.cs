@@ -235,7 +235,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             Referenceplane = null;
             RefEdge = null;
 
-            return Result.Done;
+            return Result.success;
         }
     }
 }

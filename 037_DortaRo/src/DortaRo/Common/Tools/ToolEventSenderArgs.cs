@@ -539,7 +539,7 @@ namespace DortaRo.Common.Tools
        protected Result LeaveObject()
        {
           this.ResultingObject = this;
-          return Result.Object;
+          return Result.leaveObject;
        }
        #endregion
     }
@@ -624,7 +624,7 @@ namespace DortaRo.Common.Tools
              Tool tool = CalledTool;
              if (tool != null)
              {
-                CalledTool.OnDeactivate(Result.Abort);
+                CalledTool.OnDeactivate(Result.cancel);
              }
           }
           return base.OnKeyDown(sender, e, viewMap);
@@ -653,7 +653,7 @@ namespace DortaRo.Common.Tools
 	   public override void Menu_ExitClick(object sender, EventArgs e)
        {
           base.Menu_ExitClick(sender, e);
-          this.Document.ToolStack.Pop(Tool.Result.Done);
+          this.Document.ToolStack.Pop(Tool.Result.toolDone);
        }
 
        public void DeSelectObjects(bool updateScreen)

@@ -95,7 +95,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 	public override void Menu_ExitClick(object sender, EventArgs e)
 	{
 		base.Menu_ExitClick(sender, e);
-		base.Document.ToolStack.Pop(Result.Abort);
+		base.Document.ToolStack.Pop(Result.ForcePop);
 	}
 
 	protected Result AddSelectedObject(bool multiSelect, PlanePN pln)

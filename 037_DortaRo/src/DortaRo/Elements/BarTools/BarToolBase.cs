@@ -513,7 +513,7 @@ namespace DortaRo.Elements.BarTools {
 
 			// Escape-Taste ist immer eine Abbruch-Taste.
 			if(e.KeyCode == Keys.Escape) {
-				return Tool.Result.Abort;
+				return Tool.Result.Canceled;
 			}
 			else {
 				// Hotkeys work only once at least one point has been placed.

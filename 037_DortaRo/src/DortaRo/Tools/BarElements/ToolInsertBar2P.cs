@@ -49,7 +49,7 @@ namespace DortaRo.Tools.BarElements
             // tool are redrawn away.
             UpdateAllViews(ViewUpdateReason.TransientOjectsChanged);
             //cancel tool
-            document.ToolStack.Pop(Tool.Result.Abort);
+            document.ToolStack.Pop(Tool.Result.Escape);
         }
 
         protected override global::DortaRo.Elements.BarElements.BarBaseElement NewBarElement(

@@ -32,7 +32,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 
 				if (wall == null)
 				{
-					return Result.GoOn;
+					return Result.Failed;
 				}
 
 				Cursor = new CursorFullMeasure(this);
@@ -71,7 +71,7 @@ namespace Torvolio.CaltaRa.MultiMeasurement
 				this.Cursor = new Torvolio.CyCore.Cursors.CursorChooseObject(this);
 			}
 
-			return Result.GoOn;
+			return Result.Failed;
 		}
 
 		/// <summary>

@@ -92,7 +92,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 				this.CreateObject();
 
 				// Return that we are done.
-				return Tool.Result.Done;
+				return Tool.Result.IsDone;
 			}
 
 			return baseResult;
@@ -112,10 +112,10 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 					// A surface is created only once the polygon has at least two points.
 					this.CreateObject();
 
-					return Tool.Result.Done;
+					return Tool.Result.IsDone;
 				}								
 			}
-			return Tool.Result.GoOn;
+			return Tool.Result.IsRunning;
 		}
 
 		/// <summary>
@@ -158,7 +158,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 			if (result == Tool.Result.Done)
 			{
 				CreateObject();
-				return Tool.Result.Done;
+				return Tool.Result.IsDone;
 			}
 			return result;
 		}

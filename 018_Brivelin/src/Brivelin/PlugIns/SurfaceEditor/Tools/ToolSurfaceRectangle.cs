@@ -119,10 +119,10 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 	
 					SurfaceEditor.InsertSurface(this, shapes, selectedobjects, referencePlane);
 
-					return Tool.Result.Done;
+					return Tool.Result.IsDone;
 				}								
 			}
-			return Tool.Result.GoOn;
+			return Tool.Result.IsRunning;
 		}
 
 		/// <summary>

@@ -52,13 +52,13 @@ namespace DortaRo.Common.Tools.Roof
                         if (targetPoint.GetDistanceTo(point1) < 0.0001 || targetPoint.GetDistanceTo(point2) < 0.0001)
                         {
                             CreateAndInsertIntoRoof(currRoofSurfaceEle, holeProperties, Poly);
-                            return Result.Done;
+                            return Result.ThreeClicksAreClosed;
                         }
                     }
                     // The point is cloned because targetPoint is reused for later cursor moves.
                     Poly.Points.Add(targetPoint.Clone() as Vector3);
                 }
-                return Result.GoOn;
+                return Result.None;
             }
             catch { return Result.Abort; }
         }
@@ -68,7 +68,7 @@ namespace DortaRo.Common.Tools.Roof
             if (e.KeyData == Keys.Return)
             {
                 CreateAndInsertIntoRoof(currRoofSurfaceEle, holeProperties, Poly);
-                return Result.Done;
+                return Result.ThreeClicksAreClosed;
             }
 
             return base.OnKeyDown(sender, e, viewMap);

@@ -48,13 +48,13 @@ namespace DortaRo.Common.Tools.Roof
                     this.ClickStep = 0;
                     var theShape = RectToPoly();
                     CreateAndInsertIntoRoof(currRoofSurfaceEle, holeProperties, theShape);
-                    return Result.Done;
+                    return Result.ThreeClicksAreClosed;
                 }
                 else
                 {
                     this.ClickStep = 0;
                 }
-                return Result.GoOn;
+                return Result.None;
             }
             catch { return Result.Abort; }
         }

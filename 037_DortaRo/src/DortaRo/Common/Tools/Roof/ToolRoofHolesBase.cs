@@ -254,12 +254,12 @@ namespace DortaRo.Common.Tools.Roof
             if (this.roofList.Count >= this.CntMaxRoofs)
             {
               this.resultingObject = (object) this;
-              return Result.Done;
+              return Result.completed;
             }
           }
         }
       }
-      return Result.Done;
+      return Result.ok;
     }
   }
   #endregion
@@ -313,12 +313,12 @@ namespace DortaRo.Common.Tools.Roof
             if (this.roofList.Count >= this.CntMaxRoofs)
             {
               this.resultingObject = (object) this;
-              return Result.Done;
+              return Result.completed;
             }
           }
         }
       }
-      return Result.Done;
+      return Result.ok;
     }
   }
   #endregion
@@ -380,9 +380,9 @@ namespace DortaRo.Common.Tools.Roof
       if (this.CurrRoofSurface != null)
       {
         this.resultingObject = (object) this;
-        return Result.Done;
+        return Result.completed;
       }
-      return Result.Done;
+      return Result.ok;
     }
   }
   #endregion
@@ -456,7 +456,7 @@ namespace DortaRo.Common.Tools.Roof
     {
       this.UpdateAllViews(ViewUpdateReason.InvalidateView);
       // Cancelling pops the tool with an error result, so the caller creates nothing.
-      this.document.ToolStack.Pop(Result.Abort);
+      this.document.ToolStack.Pop(Result.error);
     }
 
     public override bool GetDistance(out double dis)
@@ -590,7 +590,7 @@ namespace DortaRo.Common.Tools.Roof
               // another surface. The reference plane set above stays in place, though, so a later
               // click no longer comes back into this branch.
               this._roofVergeToolMode = 0;
-              return Result.Done;
+              return Result.ok;
             }
           }
           this.Poly.Points.Clear();
@@ -606,7 +606,7 @@ namespace DortaRo.Common.Tools.Roof
         {
           if (!this.SetPlumbPoints())
           {
-            return Result.Abort;
+            return Result.error;
           }
         }
         else if (this._roofVergeToolMode >= 5)
@@ -626,12 +626,12 @@ namespace DortaRo.Common.Tools.Roof
             return Result.finished;
           }
         }
-        return Result.Done;
+        return Result.ok;
       }
       catch (Exception ex) 
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Debug);
-        return Result.Abort;
+        return Result.error;
       }
     }
 

@@ -299,7 +299,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 			// of its own.
 			if (multiTool != null)
 			{
-				multiTool.Document.ToolStack.Pop(Torvolio.CyCore.Tools.Tool.Result.Abort);
+				multiTool.Document.ToolStack.Pop(Torvolio.CyCore.Tools.Tool.Result.CancelSilent);
 			}
 
 			base.OnFinishedDialogPage(sender, e);

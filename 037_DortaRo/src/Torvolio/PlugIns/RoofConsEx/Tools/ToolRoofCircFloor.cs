@@ -197,7 +197,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Tools {
         }
         return Result.finished;
       }
-      return Result.GoOn;
+      return Result.continueCall;
     }
     private BaseObjectCollList CreateTmpWalls(Poly3 poly) {
       BaseObjectCollList bColl = new BaseObjectCollList();

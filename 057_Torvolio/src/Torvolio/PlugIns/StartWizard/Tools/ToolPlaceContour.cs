@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.StartWizard.Tools
                                    this.roofData, this.specialCladdingData);
 
             // tool finishes
-            return Result.Done;
+            return Result.Finish;
         }
 
         #endregion

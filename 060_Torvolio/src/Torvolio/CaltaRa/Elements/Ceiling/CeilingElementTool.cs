@@ -157,7 +157,7 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 				UpdateAllViews(ViewUpdateReason.ReplaceCursor);
 			}
 
-			return Result.GoOn;
+			return Result.CONTINUE;
 		}
 
 		/// <summary>

@@ -98,6 +98,6 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 				document.EnableAllViewMans();
 			}
 		}
-		return Tool.Result.Done;
+		return Tool.Result.Success;
 	}
 }

@@ -503,7 +503,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     this.UpdateAllViews(ViewUpdateReason.DrawCursor);
                 }
             }
-            return Result.GoOn;
+            return Result.Continue;
         }
 
         public override Tool.Result OnMouseDown(object sender, MouseEventArgs e, IViewMapGeo viewMap)
@@ -589,9 +589,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     }
                     // Finish is returned once the dialog has been shown, whether it was confirmed
                     // or not. Continue is returned only when no dormer was built.
-                    return Result.Done;
+                    return Result.Finish;
                 }
-                return Result.GoOn;
+                return Result.Continue;
             }
             catch (Exception ex)
             {

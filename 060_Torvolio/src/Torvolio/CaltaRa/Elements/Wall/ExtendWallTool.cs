@@ -196,7 +196,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
             }
 
-            return Tool.Result.GoOn;
+            return Tool.Result.Standard;
         }
 
         /// <summary>
@@ -259,7 +259,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     {
                         this.wall = null;
 
-                        return Tool.Result.GoOn;
+                        return Tool.Result.Standard;
                     }
 
                     this.startAtP1 = true;
@@ -273,7 +273,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                     if (this.wall.HasFixedIntersection(false))
                     {
                         this.wall = null;
-                        return Tool.Result.GoOn;
+                        return Tool.Result.Standard;
                     }
 
                     // Here P1 stays fixed and the wall grows past P2.
@@ -307,22 +307,22 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // onto other objects.
                 this.adjustAtObjectFlags = SnapOnObjectFlags.Vertex;
 
-                return Tool.Result.GoOn;
+                return Tool.Result.Standard;
             }
             else if (this.document.DocUndoManager.CurrentEntry != null)
             {
-                return Tool.Result.Done;
+                return Tool.Result.Finished;
             }
 
             // A zero-length pick, where the start and end points coincide, is ignored.
             if (wallCursor != null  && wallCursor.CurrentWallPoint1.NearEqual(wallCursor.CurrentWallPoint2))
             {
-                return Tool.Result.GoOn;
+                return Tool.Result.Standard;
             }
 
             this.wallPoint2 = wallCursor?.CurrentWallPoint2;
             this.DetachFromWall();
-            return Tool.Result.GoOn;
+            return Tool.Result.Standard;
         }
 
         /// <summary>

@@ -53,7 +53,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             this.CreatePolyList();
             if(this.ResultingObject == null)
             {
-                return Result.GoOn;
+                return Result.Standard;
             }
 
             return Result.FinishedWithResult;
@@ -173,7 +173,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
                 if (this.ResultingObject == null)
                 {
-                    return Result.GoOn;
+                    return Result.Standard;
                 }
 
                 return Result.FinishedWithResult;
