@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // Create Object
                 CreateLinePath();
                 this.Poly.Points.Clear();
-                result = Tool.Result.GoOn;
+                result = Tool.Result.None;
             }
             return result;
         }

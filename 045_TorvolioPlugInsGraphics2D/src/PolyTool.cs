@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			{
 				InsertPoly();
 				Poly.Points.Clear();
-				result = Result.GoOn;
+				result = Result.Wait;
 			}
 			return result;
 		}

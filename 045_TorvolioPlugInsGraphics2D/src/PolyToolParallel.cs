@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.Graphics2D
         this.InsertParallelPoly();
         this.optionsControl = (ToolOptionsControl) null;
         // Unlike the key and click paths, the points are not cleared here.
-        result = Tool.Result.GoOn;
+        result = Tool.Result.Continue;
       }
       return result;
     }

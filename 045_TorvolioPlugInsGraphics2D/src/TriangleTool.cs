@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // Create Object
                 CreateTriangle();
                 base.Count = 0;
-                result = Tool.Result.GoOn;
+                result = Tool.Result.None;
             }
             return result;
         }
@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.Graphics2D
         {
             // call parent event handler
             Tool.Result result = base.TransferPoint(point);
-            if (result == Tool.Result.Done)
+            if (result == Tool.Result.Success)
             {
                 // Create Object
                 CreateTriangle();

@@ -73,7 +73,7 @@ namespace Torvolio.Plugins.Terrain
 			if (!aborted)
 			{
 				ConstructEstate();
-				return Result.GoOn;
+				return Result.OK;
 			}
 			return res;
 		}

@@ -64,7 +64,7 @@ namespace Torvolio.Plugins.Terrain
             if (!aborted)
             {
                 PlaceHill();
-                return Result.GoOn;
+                return Result.Continue;
             }
             return result;
         }

@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
         {
             UltraToolbarsManager toolbars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
             window.InvokeToolClickEvent(toolbars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "2D Graphics").Key);
-            window.InvokeToolClickEvent(toolbars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == caption).Key);
+            window.InvokeToolClickEvent(toolbars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == caption || t.Key == caption).Key);
         }
 
         /// <summary>The objects of a type in the view's foils (the drawing foil and the view's own).</summary>
@@ -145,6 +145,26 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 BaseCircle byThree = Drawn<BaseCircle>(view).Single(c => c != byCentre);
                 AssertNear(new Vector3(0, 0, 0), byThree.Circle.Center);
                 Assert.Equal(0.3, byThree.Circle.Radius, 9);
+            });
+        }
+
+        /// <summary>The triangle tool makes a triangle of its points and goes on with the next one: its base
+        /// tool answers the last point as Success, the name the triangle tool takes a complete triangle under.</summary>
+        [Fact]
+        public void TriangleOfThreePointsAndTheToolGoesOn()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = NewDocumentWithTool(window, ResourceHelper.GetGuid("TriangleTool").ToString());
+                window.InvokeToolClickEvent(ResourceHelper.GetGuid("TriangleIsosceles").ToString());
+                TriangleTool tool = Assert.IsType<TriangleTool>(CyApp.ActiveDocument.ToolStack.Peek());
+                // the first how tool draws the triangle over its base line: two points
+                Assert.Equal(Tool.Result.GoOn, ProgramWindow.Point(0, 0));
+                Assert.Empty(Drawn<BaseTriangle>(view));
+                Assert.Equal(Tool.Result.None, ProgramWindow.Point(0.4, 0));
+                Assert.Single(Drawn<BaseTriangle>(view));
+                Assert.Same(tool, CyApp.ActiveDocument.ToolStack.Peek());
+                Assert.Equal(0, tool.Count);
             });
         }
 

@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
         Finish();
         // Points are cleared so the tool stays active for the next polygon.
         Poly.Points.Clear();
-        return Result.GoOn;
+        return Result.OK;
       }
       return rslt;
     }

@@ -51,7 +51,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
           // A rejected polygon is dropped completely, and Repeat keeps the tool running so the
           // user can draw again.
           this.Poly.Points.Clear();
-          return Tool.Result.GoOn;
+          return Tool.Result.Repeat;
         }
       }
 

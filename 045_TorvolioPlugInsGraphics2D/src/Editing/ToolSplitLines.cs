@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 				CursorSplitLines loc = cursor as CursorSplitLines;
 				// Finishing with no piece marked leaves the drawing unchanged.
 				if (loc == null || loc.SegmentsToDel.Count == 0)
-					return Result.GoOn;
+					return Result.Ignore;
 				PerformOperation();
 			}
 			return result;

@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             if (!aborted)
             {
                 this.insertEstate();
-                return Result.GoOn;
+                return Result.FirstPointFinished;
             }
             return result;
         }

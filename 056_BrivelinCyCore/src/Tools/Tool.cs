@@ -962,7 +962,7 @@ namespace Torvolio.CyCore.Tools
 					// Finish(true) lets a subclass veto the abort by returning GoOn, which keeps
 					// the tool on the stack.
 					Result res = this.Finish(true);
-					if (res != Result.GoOn)
+					if (ToolStack.Kind(res) != Result.GoOn)
 					{
 						Tool tool = toolStack.Pop(res);
 					}
@@ -985,7 +985,7 @@ namespace Torvolio.CyCore.Tools
 				if (toolStack != null)
 				{
 					Result res = this.Finish(false);
-					if (res != Result.GoOn)
+					if (ToolStack.Kind(res) != Result.GoOn)
 					{
 						Tool tool = toolStack.Pop(res);
 					}

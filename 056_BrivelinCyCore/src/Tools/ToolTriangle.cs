@@ -89,7 +89,9 @@ namespace Torvolio.CyCore.Tools
 			// a new triangle begins once the last one was made (the count was set back)
 			if (this.count == 0)
 				this.points.Clear();
-			return base.TransferPoint(point);
+			// the last point answers Success, the name the triangle tools take a complete triangle under
+			Result result = base.TransferPoint(point);
+			return result == Result.Done ? Result.Success : result;
 		}
 
 		/// <summary>

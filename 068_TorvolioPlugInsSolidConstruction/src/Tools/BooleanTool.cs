@@ -63,10 +63,10 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
             Result result = base.Finish(aborted);
 
             // The operation runs only on a normal finish; if it cannot run yet the tool stays
-            // active by returning Result.GoOn.
+            // active by returning Result.None.
             if (!aborted)
             {
-                if (!PerformOperation()) return Result.GoOn;
+                if (!PerformOperation()) return Result.None;
                 return Result.Finish;
             }
 

@@ -71,7 +71,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		}
 		if (e.KeyCode == Keys.Escape && CalledTool != null)
 		{
-			CalledTool.OnDeactivate(Result.GoOn);
+			CalledTool.OnDeactivate(Result.Cancel);
 		}
 		return base.OnKeyDown(sender, e, viewMap);
 	}
