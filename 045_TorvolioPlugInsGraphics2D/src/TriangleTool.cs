@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.Graphics2D
             Tool.Result result = base.OnKeyDown(sender, e, viewMap);
             // Success from the base means three points are in. The triangle is created here and
             // None is returned in place of Success.
-            if (result == Tool.Result.Done)
+            if (result == Tool.Result.Success)
             {
                 // Create Object
                 CreateTriangle();
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.Graphics2D
         public override Tool.Result Finish(bool aborted)
         {
             Tool.Result result = base.Finish(aborted);
-            if (result == Tool.Result.Done)
+            if (result == Tool.Result.Success)
             {
                 // Create Object
                 CreateTriangle();

@@ -89,8 +89,25 @@ namespace Torvolio.CyCore.Tools
 			// a new triangle begins once the last one was made (the count was set back)
 			if (this.count == 0)
 				this.points.Clear();
-			// the last point answers Success, the name the triangle tools take a complete triangle under
-			Result result = base.TransferPoint(point);
+			return Completed(base.TransferPoint(point));
+		}
+
+		public override Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
+		{
+			return Completed(base.OnKeyDown(sender, e, viewMap));
+		}
+
+		public override Result Finish(bool aborted)
+		{
+			return Completed(base.Finish(aborted));
+		}
+
+		/// <summary>
+		/// A complete triangle (the last point, Enter, Finish) is answered as Success, the name the
+		/// triangle tools take it under.
+		/// </summary>
+		private static Result Completed(Result result)
+		{
 			return result == Result.Done ? Result.Success : result;
 		}
 
