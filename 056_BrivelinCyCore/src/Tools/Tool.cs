@@ -34,7 +34,7 @@ namespace Torvolio.CyCore.Tools
 			Object,
 			Abort,
 			Exit,
-			// named by the tools for: the tool goes on (the tool stack treats them so, ToolStack.Kind)
+			// the tools' own names for going on, each its own value (ToolStack.Kind: GoOn)
 			Processed,
 			OK,
 			None,
@@ -85,7 +85,7 @@ namespace Torvolio.CyCore.Tools
 			HadSideEffects,
 			NOP,
 			ProcessMouse,
-			// named by the tools for: the tool is done (the tool stack treats them so, ToolStack.Kind)
+			// the tools' own names for being done, each its own value (ToolStack.Kind: Done)
 			Finished,
 			FINISH,
 			eTerminateTool,
@@ -119,7 +119,7 @@ namespace Torvolio.CyCore.Tools
 			DoneAccepted,
 			ObjectTransferred,
 			Good,
-			// named by the tools for: the tool is aborted (the tool stack treats them so, ToolStack.Kind)
+			// the tools' own names for being aborted, each its own value (ToolStack.Kind: Abort)
 			DeleteLast,
 			USER_ABORT,
 			ERROR,
@@ -143,14 +143,14 @@ namespace Torvolio.CyCore.Tools
 			ReExecute,
 			AbortedWithReset,
 			Reset,
-			// named by the tools for: the tool ends with its resulting object (the tool stack treats them so, ToolStack.Kind)
+			// the tools' own names for ending with their object, each its own value (ToolStack.Kind: Object)
 			CHOOSE_FINISH,
 			JobOverWithResult,
 			DATA,
 			leaveObject,
 			ObjectFound,
 			ResultingObject,
-			// named by the tools for: the tool ends with its point (the tool stack treats them so, ToolStack.Kind)
+			// the tools' own names for ending with their point, each its own value (ToolStack.Kind: Point)
 			NewOperation,
 			YesPointFree,
 			// 036_FenviVan/src/MelvaTix/Tools/ToolRectOnPlane.cs returns DONE where its twin
@@ -959,7 +959,7 @@ namespace Torvolio.CyCore.Tools
 				ToolStack toolStack = document.ToolStack;
 				if (toolStack != null)
 				{
-					// Finish(true) lets a subclass veto the abort by returning GoOn, which keeps
+					// Finish(true) lets a subclass veto the abort by returning GoOn (or a name meaning it), which keeps
 					// the tool on the stack.
 					Result res = this.Finish(true);
 					if (ToolStack.Kind(res) != Result.GoOn)
