@@ -268,7 +268,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // running and nothing is inserted.
             if ((InsertionWall == null) || (!this.ValidPosition))
             {
-                return Result.GoOn;
+                return Result.ok;
             }
 
             // Each click inserts a clone, so the cursoring window stays free for the next
@@ -377,7 +377,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 }
             }
             
-            return Result.GoOn;
+            return Result.ok;
         }
 
         #endregion

@@ -296,7 +296,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			if (srcObject != null)
 			{
                 LocalCreateCompleteContour();
-                return Result.Done;
+                return Result.OK;
 			}
 			else return base.TransferObject ();
 		}

@@ -172,14 +172,15 @@ namespace Torvolio.CyCore.Tools
 				case Tool.Result.Hold: case Tool.Result.ConsumeEvent: case Tool.Result.Handling:
 				case Tool.Result.Retry: case Tool.Result.NotDone: case Tool.Result.Standard:
 				case Tool.Result.HadSideEffects: case Tool.Result.NOP: case Tool.Result.ProcessMouse:
+				case Tool.Result.Successful: case Tool.Result.success: case Tool.Result.ok:
 					return Tool.Result.GoOn;
 				case Tool.Result.Finished: case Tool.Result.FINISH: case Tool.Result.eTerminateTool:
 				case Tool.Result.rFinish: case Tool.Result.End: case Tool.Result.Finish: case Tool.Result.Success:
-				case Tool.Result.CalledEndToolAutomatically: case Tool.Result.Successful:
-				case Tool.Result.Completed: case Tool.Result.ok: case Tool.Result.Complete:
+				case Tool.Result.CalledEndToolAutomatically:
+				case Tool.Result.Completed: case Tool.Result.Complete:
 				case Tool.Result.NORMAL_FINISH: case Tool.Result.FINISHED_FOR_GOOD: case Tool.Result.IsDone:
 				case Tool.Result.NextTool: case Tool.Result.DataReceived: case Tool.Result.JobOverNoAbort:
-				case Tool.Result.SUCCESS: case Tool.Result.FINISHED: case Tool.Result.success:
+				case Tool.Result.SUCCESS: case Tool.Result.FINISHED:
 				case Tool.Result.ThreeClicksAreClosed: case Tool.Result.completed: case Tool.Result.toolDone:
 				case Tool.Result.DataReceivedAbortCurrActionAndFinish: case Tool.Result.Succeeded:
 				case Tool.Result.Handled: case Tool.Result.Close: case Tool.Result.rDone:

@@ -79,7 +79,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				// While a mouse button is held only the base handling runs; hover does not change.
 				if (e.Button != 0)
 				{
-					return Tool.Result.Done;
+					return Tool.Result.OK;
 				}
 				BaseObject objUnderCursor = this.ObjUnderCursor;
 				// The returned list is not used.
@@ -116,7 +116,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 					{
 						this.hovering = null;
 						this.UpdateCursor();
-						return Tool.Result.Done;
+						return Tool.Result.OK;
 					}
 				}
 				else
@@ -129,7 +129,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				{
 					this.UpdateCursor();
 				}
-				return Tool.Result.Done;
+				return Tool.Result.OK;
 			}
 			catch (Exception ex)
 			{
@@ -226,7 +226,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			// Clicks in views whose manager is not ViewManGraphics are ignored.
 			if (!(startViewMap.ViewMan is ViewManGraphics))
 			{
-				return Tool.Result.Done;
+				return Tool.Result.OK;
 			}
 			Tool.Result baseResult = base.TransferPoint(point);
 			try
@@ -255,7 +255,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 						this.SetHighlighted(true, this.GetObjectsToHighlight());
 					}
 				}
-				return Tool.Result.Done;
+				return Tool.Result.OK;
 			}
 			catch (BaseException)
 			{

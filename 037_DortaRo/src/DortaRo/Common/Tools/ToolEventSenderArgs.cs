@@ -524,7 +524,7 @@ namespace DortaRo.Common.Tools
 
        public override Result OnMouseLeave(object sender, System.EventArgs e, IViewMapGeo viewMap)
        {
-          return Result.Done;
+          return Result.OK;
        }
 
        public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
@@ -576,7 +576,7 @@ namespace DortaRo.Common.Tools
              P2 = new Vector3(targetPoint);
              return Result.finished;
           }
-          return Result.Done;
+          return Result.OK;
        }
        public override void SetStatusbarText()
        {
@@ -612,7 +612,7 @@ namespace DortaRo.Common.Tools
                 // Shift enables additive picking only when more than one element may be selected.
                 // Any key release clears it again.
                 this.ShiftSelectionActive = true;
-                return Result.Done;
+                return Result.OK;
              }
           }
           else if (e.KeyCode == Keys.Escape)
@@ -647,7 +647,7 @@ namespace DortaRo.Common.Tools
                 FillMenu();
              }
           }
-          return Result.Done;
+          return Result.OK;
        }
 
 	   public override void Menu_ExitClick(object sender, EventArgs e)
@@ -742,7 +742,7 @@ namespace DortaRo.Common.Tools
                 }
                 this.AddSelectedObject(this.ShiftSelectionActive, iE as BaseObject);
             }
-            return Result.Done;
+            return Result.OK;
          }
 
        public override void SetStatusbarText()

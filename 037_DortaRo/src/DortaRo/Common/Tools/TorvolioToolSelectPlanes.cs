@@ -67,7 +67,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		if (e.KeyCode == Keys.ShiftKey && !singleSelection)
 		{
 			ShiftSelectionActive = true;
-			return Result.Done;
+			return Result.OK;
 		}
 		if (e.KeyCode == Keys.Escape && CalledTool != null)
 		{
@@ -89,7 +89,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		{
 			menu = contextMenu;
 		}
-		return Result.Done;
+		return Result.OK;
 	}
 
 	public override void Menu_ExitClick(object sender, EventArgs e)
@@ -133,7 +133,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		}
 		FireOnSelectedObject(this, new ToolEventSenderArgs(pln));
 		UpdateCursorPlanes();
-		return Result.Done;
+		return Result.OK;
 	}
 
 	private void UpdateCursorPlanes()
@@ -169,7 +169,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 			PlanePN planePN = SnapPlanePN(out snapObject);
 			if (planePN == null)
 			{
-				return Result.Done;
+				return Result.OK;
 			}
 			if (snapObject is Line3)
 			{
@@ -191,13 +191,13 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 				Triangle3List triangle3List = Cursor3dUniversal.SurfaceUnderCursor(this, point);
 				if (triangle3List == null)
 				{
-					return Result.Done;
+					return Result.OK;
 				}
 				planePN.Point.Tag = triangle3List;
 			}
 			else
 			{
-				return Result.Done;
+				return Result.OK;
 			}
 			// The snap object must be attached before AddSelectedObject, because
 			// UpdateCursorPlanes copies it onto the triangles.
@@ -207,7 +207,7 @@ public class TorvolioToolSelectPlanes : TorvolioToolNestable
 		catch (Exception ex)
 		{
 			Logging.Log(this, ex.StackTrace, LoggingType.Error);
-			return Result.Done;
+			return Result.OK;
 		}
 	}
 

@@ -65,7 +65,7 @@ namespace DortaRo.Elements.BarTools {
 			else if(e.KeyCode == Keys.ShiftKey && this.MultiSelect == true) {
 					// ShiftTaste(Mehrfachselektion)
 					this.ShiftSelectionActive	= true;
-					return Tool.Result.Success;
+					return Tool.Result.GoOn;
 				}
 			return base.OnKeyDown(sender,e,viewMap);
 		}
@@ -92,7 +92,7 @@ namespace DortaRo.Elements.BarTools {
 				menu	= contextMenu;
 				FillMenu();
 			}
-			return CyCore.Tools.Tool.Result.Success;
+			return CyCore.Tools.Tool.Result.GoOn;
 		}
 
 		/// <summary>
@@ -178,7 +178,7 @@ namespace DortaRo.Elements.BarTools {
 
 				}
 			} // if(node != null)
-			return CyCore.Tools.Tool.Result.Success;
+			return CyCore.Tools.Tool.Result.GoOn;
 		}
 
 		/// <summary>

@@ -119,7 +119,7 @@ namespace Torvolio.CaltaRa.Model
 				return Result.Done;
 			}
 			// Clicking outside every contour fails and does not finish the tool.
-			return Result.Abort;
+			return Result.Failed;
 		}
 
 
