@@ -77,14 +77,14 @@ namespace Torvolio.PlugIns.Graphics2D
             Tool.Result result = base.OnKeyDown(sender, e, viewMap);
             // Success from the base means three points are in. The triangle is created here and
             // None is returned in place of Success.
-            if (result == Tool.Result.Done)
+            if (result == Tool.Result.Success)
             {
                 // Create Object
                 CreateTriangle();
                 // Count is reset only after CreateTriangle has read the triangle, so collecting
                 // starts over.
                 base.Count = 0;
-                return Tool.Result.GoOn;
+                return Tool.Result.None;
             }
             return result;
         }
@@ -96,12 +96,12 @@ namespace Torvolio.PlugIns.Graphics2D
         public override Tool.Result Finish(bool aborted)
         {
             Tool.Result result = base.Finish(aborted);
-            if (result == Tool.Result.Done)
+            if (result == Tool.Result.Success)
             {
                 // Create Object
                 CreateTriangle();
                 base.Count = 0;
-                result = Tool.Result.GoOn;
+                result = Tool.Result.None;
             }
             return result;
         }
@@ -114,12 +114,12 @@ namespace Torvolio.PlugIns.Graphics2D
         {
             // call parent event handler
             Tool.Result result = base.TransferPoint(point);
-            if (result == Tool.Result.Done)
+            if (result == Tool.Result.Success)
             {
                 // Create Object
                 CreateTriangle();
                 base.Count = 0;
-                result = Tool.Result.GoOn;
+                result = Tool.Result.None;
             }
             return result;
         }

@@ -34,6 +34,125 @@ namespace Torvolio.CyCore.Tools
 			Object,
 			Abort,
 			Exit,
+			// the tools' own names for going on, each its own value (ToolStack.Kind: GoOn)
+			Processed,
+			OK,
+			None,
+			eOk,
+			proceed,
+			rOK,
+			Error,
+			Ok,
+			CONTINUE,
+			Processing,
+			Fail,
+			Continue,
+			ErrorState,
+			NotAppropriateTarget,
+			invalidState,
+			Transfer,
+			NoAction,
+			InProgress,
+			TransferPointProcessed,
+			TransferPointError,
+			Failed,
+			DONT_CARE,
+			IsRunning,
+			Invalid,
+			Idle,
+			NoData,
+			Repeat,
+			Nothing,
+			Next,
+			FAILURE,
+			NotFinished,
+			NOK,
+			redrawAllViews,
+			Running,
+			failure,
+			continueCall,
+			ContinueInput,
+			Ignore,
+			Failure,
+			Wait,
+			FirstPointFinished,
+			Hold,
+			ConsumeEvent,
+			Handling,
+			Retry,
+			NotDone,
+			Standard,
+			HadSideEffects,
+			NOP,
+			ProcessMouse,
+			Successful,
+			success,
+			ok,
+			// the tools' own names for being done, each its own value (ToolStack.Kind: Done)
+			Finished,
+			FINISH,
+			eTerminateTool,
+			rFinish,
+			End,
+			Finish,
+			Success,
+			CalledEndToolAutomatically,
+			Completed,
+			Complete,
+			NORMAL_FINISH,
+			FINISHED_FOR_GOOD,
+			IsDone,
+			NextTool,
+			DataReceived,
+			JobOverNoAbort,
+			SUCCESS,
+			FINISHED,
+			ThreeClicksAreClosed,
+			completed,
+			toolDone,
+			DataReceivedAbortCurrActionAndFinish,
+			Succeeded,
+			Handled,
+			Close,
+			rDone,
+			SuccessFinished,
+			DoneAccepted,
+			ObjectTransferred,
+			Good,
+			// the tools' own names for being aborted, each its own value (ToolStack.Kind: Abort)
+			DeleteLast,
+			USER_ABORT,
+			ERROR,
+			CANCEL,
+			Cancel,
+			ABORT,
+			JobOverWithHardAbort,
+			Discard,
+			InternalError,
+			CancelTransfer,
+			Aborted,
+			DESCRIBED_CANCEL,
+			error,
+			cancel,
+			Done_Ignoring,
+			canceled,
+			ForcePop,
+			Canceled,
+			Escape,
+			CancelSilent,
+			ReExecute,
+			AbortedWithReset,
+			Reset,
+			// the tools' own names for ending with their object, each its own value (ToolStack.Kind: Object)
+			CHOOSE_FINISH,
+			JobOverWithResult,
+			DATA,
+			leaveObject,
+			ObjectFound,
+			ResultingObject,
+			// the tools' own names for ending with their point, each its own value (ToolStack.Kind: Point)
+			NewOperation,
+			YesPointFree,
 			// 036_FenviVan/src/MelvaTix/Tools/ToolRectOnPlane.cs returns DONE where its twin
 			// 069_Brivelin/src/Brivelin/AECPlus/Tools/ToolRectOnPlane.cs returns Done (second corner).
 			DONE = Done,
@@ -879,10 +998,10 @@ namespace Torvolio.CyCore.Tools
 				ToolStack toolStack = document.ToolStack;
 				if (toolStack != null)
 				{
-					// Finish(true) lets a subclass veto the abort by returning GoOn, which keeps
+					// Finish(true) lets a subclass veto the abort by returning GoOn (or a name meaning it), which keeps
 					// the tool on the stack.
 					Result res = this.Finish(true);
-					if (res != Result.GoOn)
+					if (ToolStack.Kind(res) != Result.GoOn)
 					{
 						Tool tool = toolStack.Pop(res);
 					}
@@ -905,7 +1024,7 @@ namespace Torvolio.CyCore.Tools
 				if (toolStack != null)
 				{
 					Result res = this.Finish(false);
-					if (res != Result.GoOn)
+					if (ToolStack.Kind(res) != Result.GoOn)
 					{
 						Tool tool = toolStack.Pop(res);
 					}

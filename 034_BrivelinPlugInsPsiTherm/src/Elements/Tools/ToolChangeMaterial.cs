@@ -79,7 +79,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				// While a mouse button is held only the base handling runs; hover does not change.
 				if (e.Button != 0)
 				{
-					return Tool.Result.Done;
+					return Tool.Result.OK;
 				}
 				BaseObject objUnderCursor = this.ObjUnderCursor;
 				// The returned list is not used.
@@ -116,7 +116,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 					{
 						this.hovering = null;
 						this.UpdateCursor();
-						return Tool.Result.Done;
+						return Tool.Result.OK;
 					}
 				}
 				else
@@ -129,12 +129,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 				{
 					this.UpdateCursor();
 				}
-				return Tool.Result.Done;
+				return Tool.Result.OK;
 			}
 			catch (Exception ex)
 			{
 				Logging.Log(this, ex.StackTrace, LoggingType.Error);
-				return Tool.Result.GoOn;
+				return Tool.Result.NOK;
 			}
 		}
 
@@ -226,7 +226,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			// Clicks in views whose manager is not ViewManGraphics are ignored.
 			if (!(startViewMap.ViewMan is ViewManGraphics))
 			{
-				return Tool.Result.Done;
+				return Tool.Result.OK;
 			}
 			Tool.Result baseResult = base.TransferPoint(point);
 			try
@@ -255,7 +255,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 						this.SetHighlighted(true, this.GetObjectsToHighlight());
 					}
 				}
-				return Tool.Result.Done;
+				return Tool.Result.OK;
 			}
 			catch (BaseException)
 			{
@@ -276,7 +276,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			if (result == Tool.Result.Done)
 			{
 				this.ApplyMaterial();
-				result2 = Tool.Result.Done;
+				result2 = Tool.Result.FINISHED;
 			}
 			else
 			{

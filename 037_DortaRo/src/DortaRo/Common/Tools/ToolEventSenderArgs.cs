@@ -524,7 +524,7 @@ namespace DortaRo.Common.Tools
 
        public override Result OnMouseLeave(object sender, System.EventArgs e, IViewMapGeo viewMap)
        {
-          return Result.Done;
+          return Result.OK;
        }
 
        public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
@@ -539,7 +539,7 @@ namespace DortaRo.Common.Tools
        protected Result LeaveObject()
        {
           this.ResultingObject = this;
-          return Result.Object;
+          return Result.leaveObject;
        }
        #endregion
     }
@@ -576,7 +576,7 @@ namespace DortaRo.Common.Tools
              P2 = new Vector3(targetPoint);
              return Result.finished;
           }
-          return Result.Done;
+          return Result.OK;
        }
        public override void SetStatusbarText()
        {
@@ -612,7 +612,7 @@ namespace DortaRo.Common.Tools
                 // Shift enables additive picking only when more than one element may be selected.
                 // Any key release clears it again.
                 this.ShiftSelectionActive = true;
-                return Result.Done;
+                return Result.OK;
              }
           }
           else if (e.KeyCode == Keys.Escape)
@@ -624,7 +624,7 @@ namespace DortaRo.Common.Tools
              Tool tool = CalledTool;
              if (tool != null)
              {
-                CalledTool.OnDeactivate(Result.Abort);
+                CalledTool.OnDeactivate(Result.cancel);
              }
           }
           return base.OnKeyDown(sender, e, viewMap);
@@ -647,13 +647,13 @@ namespace DortaRo.Common.Tools
                 FillMenu();
              }
           }
-          return Result.Done;
+          return Result.OK;
        }
 
 	   public override void Menu_ExitClick(object sender, EventArgs e)
        {
           base.Menu_ExitClick(sender, e);
-          this.Document.ToolStack.Pop(Tool.Result.Done);
+          this.Document.ToolStack.Pop(Tool.Result.toolDone);
        }
 
        public void DeSelectObjects(bool updateScreen)
@@ -742,7 +742,7 @@ namespace DortaRo.Common.Tools
                 }
                 this.AddSelectedObject(this.ShiftSelectionActive, iE as BaseObject);
             }
-            return Result.Done;
+            return Result.OK;
          }
 
        public override void SetStatusbarText()
