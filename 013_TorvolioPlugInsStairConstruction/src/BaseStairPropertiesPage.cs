@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.StairConstruction
         ///  <description>Description</description>
         /// </listheader>
         ///  <item>
-        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.DataInvalid"/></term> 
+        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.Error"/></term> 
         ///   <description>If updating could not be performed.</description>
         /// </item> 
         ///  <item>
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.StairConstruction
         ///   <description>If control´s elements are updated.</description>
         /// </item>
         ///  <item>
-        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated"/></term> 
+        ///   <term><see cref="Torvolio.CyGUI.Base.UpdateDialogDataResult.Disseminated"/></term> 
         ///   <description>If the dialogs data has been updated.</description>
         /// </item>
         /// </list>
@@ -119,13 +119,13 @@ namespace Torvolio.PlugIns.StairConstruction
             // Hier das Problem, dass beim Erzeugen der Mainbuilder, das update in die Elementdaten erfolgt ist.
             // und die steht mehrfach im Stack. Hier eine Flag mit der genau das verhindert wird.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NotUpdated;
 
             // Data is edited only after a cloned model has been checked, so a null or foreign data
             // object ends here before any control or field is touched.
             BaseStairProperties aStair = Data as BaseStairProperties;
             if (aStair == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
 
             InitReplacementViewTypes(aStair);
 
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.StairConstruction
             // data while the page is only being filled.
             StaircaseBase aStaircase = BaseStair.NewStairModel((BaseStairProperties)aStair.Clone());  // Die Treppenunterklasse auf jedem Fall erstellen
             if (aStaircase == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
 
             // Setting control values below raises their ValueChanged handlers; this flag makes
             // those handlers and nested UpdateDialogData calls return early. It is reset in
@@ -148,7 +148,7 @@ namespace Torvolio.PlugIns.StairConstruction
                     // Beim setzen der Elementdaten darf der StairBuilder noch nicht berechnet sein, weil sonst beim Treppenhersteller
                     // zuerst der Builder neu erstellt wird und dann nochmal erstellt wird wegen der veraenderten Elementdaten.
                     if (!(aStaircase.Compute()))
-                        return UpdateDialogDataResult.DataInvalid;
+                        return UpdateDialogDataResult.Error;
 
                     chkNiveau.Checked = aStair.LevelChangeable;
                     // The height shown is derived from the levels, not read from StairHeight; for
@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.StairConstruction
                     aStair.LevelStart = numLevelStart.Value;
                     aStair.ReplacementViewType = ReplacementViewType;
                     UpdateGui();
-                    return UpdateDialogDataResult.DataValidated;
+                    return UpdateDialogDataResult.Disseminated;
                 }
             }
             finally

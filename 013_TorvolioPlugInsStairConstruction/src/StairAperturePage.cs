@@ -51,10 +51,10 @@ namespace Torvolio.PlugIns.StairConstruction
       // Setting the controls raises change events that call back in here; this guard stops that
       // recursion.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
       BaseStairProperties data = this.Data as BaseStairProperties;
       if (data == null)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.Ok;
       this.updatingDialogData = true;
       UpdateDialogDataResult updateDialogDataResult;
       // false copies the data into the controls; true writes the control values back into the
@@ -69,7 +69,7 @@ namespace Torvolio.PlugIns.StairConstruction
       {
         data.StairAperture = this.chkStairAperture.Checked;
         data.Headway = this.numHeadway.Value;
-        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+        updateDialogDataResult = UpdateDialogDataResult.RefreshOthers;
       }
       this.updatingDialogData = false;
       return updateDialogDataResult;

@@ -180,14 +180,14 @@ namespace Torvolio.PlugIns.StairConstruction
 			// into this method; while a transfer is running, further calls return None and do
 			// nothing.
 			if ( this.updatingDialogData )
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 
 			// The page only works on BaseStairProperties. Any other Data type, or null, returns
 			// Failed before the guard flag is set, so no control or data is touched.
 			BaseStairProperties railTypes = this.Data as BaseStairProperties;
 			if ( railTypes == null )
 				// No railTypes data available.
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Failed;
 
 			// This flag is cleared again only at the end of the method, after EnableControls.
 			this.updatingDialogData = true;
@@ -287,7 +287,7 @@ namespace Torvolio.PlugIns.StairConstruction
 				else
 					railTypes.HandrailRight = this.banister;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Data;
 			}
 
 			// Runs in both directions, so panel states always follow the current combo selections.

@@ -58,7 +58,7 @@ namespace Torvolio.PlugIns.StairConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
 
-            return UpdateDialogDataResult.NoOperation;
+            return UpdateDialogDataResult.None;
         }
 
         #endregion // Methoden(Protected)

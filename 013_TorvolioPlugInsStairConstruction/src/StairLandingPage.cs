@@ -74,12 +74,12 @@ namespace Torvolio.PlugIns.StairConstruction
         {
             // Guards against re-entry while a value is being written to or read from the editor.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
 
             BaseStairProperties baseStair = this.Data as BaseStairProperties;
             // Only stair properties are supported; any other data reports failure.
             if (baseStair == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
 
             this.updatingDialogData = true;
             UpdateDialogDataResult ret;
@@ -89,12 +89,12 @@ namespace Torvolio.PlugIns.StairConstruction
             if (updateDialogData == false)
             {
                 this.numMinLength.Value = baseStair.MinDistanceToNextLanding;
-                ret = UpdateDialogDataResult.DialogUpdated;
+                ret = UpdateDialogDataResult.Updated;
             }
             else
             {
                 baseStair.MinDistanceToNextLanding = this.numMinLength.Value;
-                ret = UpdateDialogDataResult.DataValidated;
+                ret = UpdateDialogDataResult.DataChanged;
             }
 
             this.updatingDialogData = false;

@@ -154,13 +154,13 @@ namespace Torvolio.PlugIns.StairConstruction
             // at once without touching the data.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Ok;
             }
 
             BaseStairProperties props = (this.Data as BaseStairProperties);
             if (props == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
             }
 
             // Assigning the editor values below can raise their change events, and the flag stops
@@ -231,7 +231,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 numStringboardThickness.Value = props.StringboardThickness;
                 numDistanceStepToStringboard.Value = props.DistanceStepToStringboard;
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataToDisplay;
             }
 
             // Stringboard thickness and step-to-stringboard distance apply only to winder stairs,

@@ -170,14 +170,14 @@ namespace Torvolio.CyCatalog
       // A nested call made while a transfer is running returns Abort instead of transferring
       // again.
       if (updatingDialogData) {
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.Abort;
       }
       updatingDialogData = true;
       UpdateDialogDataResult result;
       if (updateDialogData) {
         // from dialog to data
 
-        result = UpdateDialogDataResult.DataValidated;
+        result = UpdateDialogDataResult.CollectValues;
       }
       else {
         // from data to dialog

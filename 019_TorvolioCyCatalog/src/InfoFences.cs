@@ -135,14 +135,14 @@ namespace Torvolio.CyCatalog
          // write the combo value back before the editor is filled.
          if( updatingDialogData )
          {
-            return UpdateDialogDataResult.NoOperation;
+            return UpdateDialogDataResult.Ok;
          }
 
          // With no loaded object there is nothing to read or write, so the caller is told the
          // update failed.
          if( prvControl.CurrentObject == null )
          {
-            return UpdateDialogDataResult.DataInvalid;
+            return UpdateDialogDataResult.Failed;
          }
 
          updatingDialogData = true;
@@ -165,7 +165,7 @@ namespace Torvolio.CyCatalog
                   }
                }
 
-               result = UpdateDialogDataResult.DataValidated;
+               result = UpdateDialogDataResult.Settings;
             }
             else
             {
@@ -181,7 +181,7 @@ namespace Torvolio.CyCatalog
                   }
                }
 
-               result = UpdateDialogDataResult.DialogUpdated;
+               result = UpdateDialogDataResult.Data;
             }
 
             // The default height only applies in automatic drop mode; in every other mode the

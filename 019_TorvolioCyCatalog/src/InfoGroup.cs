@@ -338,12 +338,12 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
             // dialog stuck ignoring updates.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
 
             if (this.torvolioPreview.CurrentObject == null)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoData;
             }
 
             this.updatingDialogData = true;
@@ -367,7 +367,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
                         }
                     }
 
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.DialogDataUpdated;
                 }
                 else
                 {
@@ -383,7 +383,7 @@ using CatalogTreeView = Torvolio.CyGUI.Controls.CatalogTreeView;
                         }
                     }
 
-                    result = UpdateDialogDataResult.DialogUpdated;
+                    result = UpdateDialogDataResult.ControlsUpdated;
                 }
 
                 // The default height only has an effect in Flush mode, so the editor is enabled

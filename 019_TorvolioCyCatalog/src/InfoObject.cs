@@ -226,10 +226,10 @@ namespace Torvolio.CyCatalog
       // here. This guard stops that nested call from writing the half-updated controls back to the
       // object.
       if (updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
 
       if (_preview.CurrentObject == null)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.Cancel;
 
       updatingDialogData = true;
 
@@ -245,7 +245,7 @@ namespace Torvolio.CyCatalog
               _preview.CurrentObject.DefaultZ = (numDefaultZ.Value + (0.5 * _initial_size.z));
           }
 
-          result = UpdateDialogDataResult.DataValidated;
+          result = UpdateDialogDataResult.OK;
         }
         else // Member to control.
         {
@@ -256,7 +256,7 @@ namespace Torvolio.CyCatalog
               numDefaultZ.Value = (_preview.CurrentObject.DefaultZ) - (0.5 * _initial_size.z);
           }
 
-          result = UpdateDialogDataResult.DialogUpdated;
+          result = UpdateDialogDataResult.Changed;
         }
 
         // The default height only applies when the object is placed at the cursor, so the editor

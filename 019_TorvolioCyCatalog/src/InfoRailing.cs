@@ -157,14 +157,14 @@ namespace Torvolio.CyCatalog
             // values back to the object.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
 
             // Without a loaded object there is nothing to read or write; callers get Error and the
             // controls keep their values.
             if (this.prvControl.CurrentObject == null)
             {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
             }
 
             this.updatingDialogData = true;
@@ -189,7 +189,7 @@ namespace Torvolio.CyCatalog
                         }
                     }
 
-                    retVal = UpdateDialogDataResult.DataValidated;
+                    retVal = UpdateDialogDataResult.FromControl;
                 }
                 else
                 {

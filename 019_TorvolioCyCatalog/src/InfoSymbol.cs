@@ -147,14 +147,14 @@ namespace Torvolio.CyCatalog
             // This re-entrancy guard returns NoOperation when the method is called again while an
             // update is running.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoErrors;
 
             this.updatingDialogData = true;
 
             // When updateDialogData is false the result is DialogUpdated, and when it is true the
             // result is DataValidated.
             UpdateDialogDataResult result = (!updateDialogData ? UpdateDialogDataResult.TextChanged :
-                                                     UpdateDialogDataResult.DataValidated);
+                                                     UpdateDialogDataResult.ImageChanged);
 
             this.updatingDialogData = false;
 

@@ -118,7 +118,7 @@ public partial class InfoTexture : CyDialog
         // change events that call back into this method.
         if (updatingDialogData)
         {
-            return UpdateDialogDataResult.NoOperation;
+            return UpdateDialogDataResult.None;
         }
         updatingDialogData = true;
 
@@ -134,7 +134,7 @@ public partial class InfoTexture : CyDialog
                 m_EditImageData.Width = numWidth.Value;
             }
 
-            updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+            updateDialogDataResult = UpdateDialogDataResult.Saved;
         }
         else
         {

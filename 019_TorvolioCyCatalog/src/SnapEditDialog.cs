@@ -295,7 +295,7 @@ namespace Torvolio.CyCatalog
             // that lead back to this method.
             if (this.updatingDialogData)
             {
-                return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+                return Torvolio.CyGUI.Base.UpdateDialogDataResult.None;
             }
             this.updatingDialogData = true;
             Torvolio.CyGUI.Base.UpdateDialogDataResult updateDialogDataResult;
@@ -303,7 +303,7 @@ namespace Torvolio.CyCatalog
             // editable, so it only reports DataValidated.
             if (updateDialogData)
             {
-                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
+                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.ChildExchanged;
             }
             else
             {
@@ -317,7 +317,7 @@ namespace Torvolio.CyCatalog
                     this.snapPoints.Add(vector3);
                 }
                 this.FillSnapPointList();
-                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
+                updateDialogDataResult = Torvolio.CyGUI.Base.UpdateDialogDataResult.Internal;
             }
             this.UpdateButtons();
             this.updatingDialogData = false;

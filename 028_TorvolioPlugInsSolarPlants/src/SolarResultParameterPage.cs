@@ -126,17 +126,17 @@ namespace Torvolio.PlugIns.SolarPlants
             // transfer does not run twice.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Empty;
             }
 
             SolarResultProperties data = Data as SolarResultProperties;
             if (data == null)
             {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
             }
             // This stays the result if an exception is logged below before either branch
             // completes.
-            UpdateDialogDataResult updateDialogDataResult = UpdateDialogDataResult.NoOperation;
+            UpdateDialogDataResult updateDialogDataResult = UpdateDialogDataResult.PostExecute;
 
             updatingDialogData = true;
             try
@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.SolarPlants
                     // Listeners are only told about the update after the results have been
                     // recomputed.
                     data.InvokeEvent(DialogDataEventType.UpdateDialog, null, EventArgs.Empty);
-                    updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+                    updateDialogDataResult = UpdateDialogDataResult.Updated;
                 }
                 else
                 {

@@ -118,16 +118,16 @@ namespace Torvolio.PlugIns.SolarPlants
 			if (this.updatingDialogData)
 			{
 				// prevent endless recursion...
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.NoSuccess;
 			}
 
 			SolarResultProperties resultProps = this.Data as SolarResultProperties;
 			if (resultProps == null)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 
-			UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
+			UpdateDialogDataResult result = UpdateDialogDataResult.Success;
 			this.updatingDialogData = true;
 			try
 			{
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				// other direction reports NoChange.
 				if (updateDialogData)
 				{
-					result = UpdateDialogDataResult.NoOperation;
+					result = UpdateDialogDataResult.NoChange;
 				}
 				else
 				{
@@ -165,7 +165,7 @@ namespace Torvolio.PlugIns.SolarPlants
 						this.numNumberOfModules.Value = plantSection.NumberOfModules;
 						this.numSectionPower.Value = plantSection.PeakPower * plantSection.NumberOfModules;
 					}
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.Updated;
 				}
 			}
 			catch (Exception ex)

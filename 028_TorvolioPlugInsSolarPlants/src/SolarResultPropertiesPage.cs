@@ -115,14 +115,14 @@ namespace Torvolio.PlugIns.SolarPlants
 			// editor values or the checkbox can trigger another update round.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChanges;
 			}
 			SolarResultProperties solarResultProperties = base.Data as SolarResultProperties;
 			if (solarResultProperties == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NoObject;
 			}
-			UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
+			UpdateDialogDataResult result = UpdateDialogDataResult.AllChanges;
 			updatingDialogData = true;
 			try
 			{
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				{
 					solarResultProperties.OwnConsumptionPercentage = numOwnConsumptionPercentage.Value;
 					solarResultProperties.ActualPriceOfPower = numActualPriceOfPower.Value;
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.Successful;
 				}
 				else
 				{

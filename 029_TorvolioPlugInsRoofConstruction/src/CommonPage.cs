@@ -74,11 +74,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// Re-entry guard: setting Checked or Value below can raise change events that call
 			// back into this method while it is running.
 			if(updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 
 			RoofStyleProperties props = Data as RoofStyleProperties;
 			if(props == null)
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 
 			updatingDialogData = true;
 			
@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					// The height field is a one-shot offset, not a stored property, so it always
 					// shows zero on load.
 					numBaseHeight.Value						= 0.0;
-					ret = UpdateDialogDataResult.DialogUpdated;
+					ret = UpdateDialogDataResult.Updated;
 				}
 				else
 				{
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					props.ShowPrincipalCornice				= chkPrincipalCornice.Checked;
 					props.ShowSchematically					= chkSchematically.Checked;
 					props.ShowCladdingDetails				= chkRoofCladding.Checked;
-					ret = UpdateDialogDataResult.DataValidated;
+					ret = UpdateDialogDataResult.Ok;
 				}
 				// Detail boxes are disabled whenever outline mode is on, in both directions of the
 				// transfer.

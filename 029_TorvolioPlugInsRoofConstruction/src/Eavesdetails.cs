@@ -223,7 +223,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// Setting the radio buttons below raises their CheckedChanged handlers, which call
 			// OnDialogPageChanged. This flag makes any re-entry return at once instead of looping.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.nothingMoreToDo;
 
 			updatingDialogData = true;
 			RoofStyleBaseProperties rsProps = Data as RoofStyleBaseProperties;
@@ -232,7 +232,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// The flag must be cleared on every exit path. If it stayed set, every later call
 				// would return nothingMoreToDo and the page would stop updating.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.unchanged;
 			}
 			PrincipalCorniceProperties cornice = rsProps.DefaultCrease.Cornice;
 
@@ -335,7 +335,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                     }
 
                 }
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.fireGlobalUpdate;
 			}
 
 			// The Enabled state is set further down, so this check sees the state left by the

@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			{
 				if (updatingDialogData == true)
 				{
-					return UpdateDialogDataResult.NoOperation;
+					return UpdateDialogDataResult.Ok;
 				}
 
 				updatingDialogData = true;
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				if (jsip == null)
 				{
 					updatingDialogData = false;
-					return UpdateDialogDataResult.DataTypeInvalid;
+					return UpdateDialogDataResult.Error;
 				}
 
 				UpdateDialogDataResult result;
@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						jsip.VariableValue = JampSillVariable.DistancetoKerv_r;
 					}
 					
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.OkUpdateData;
 				}
 
 				updatingDialogData = false;

@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// so they cannot write half-loaded values back into the section.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			}
 			updatingDialogData = true;
 			RoofStyleBaseProperties roofStyle = Data as RoofStyleBaseProperties;
@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if( jampsillProps == null )
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Invalid;
 			}
 			UpdateDialogDataResult result;
 			if( updateDialogData == false )
@@ -136,7 +136,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				crease.ConstructionThickness = numConstructionThickness.Value;
 				jampsillProps.JambWallDistance = numJambWallDistance.Value;
 				
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataChanged;
 			}
 			updatingDialogData = false;
 			return result;

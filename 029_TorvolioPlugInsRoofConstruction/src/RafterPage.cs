@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             // into this method. The flag makes those nested calls return without doing anything.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Nothing;
             }
             this.updatingDialogData = true;
             RoofStyleBaseProperties baseProperties = base.Data as RoofStyleBaseProperties;
@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             if (baseProperties == null)
             {
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.SkippedPageDependingOnDataType;
             }
             UpdateDialogDataResult result;
             bool previewUpdated = false;
@@ -179,7 +179,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                         crease.Rafter = (RafterProperties)this.rafterProperties.Clone();
                     }
                 }
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.YES;
             }
             // The load path does not draw, so the preview is drawn here from the stored default
             // crease.

@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       // Re-entry guard: setting control values can raise change handlers that call back in here; a
       // nested call returns None without touching controls or data.
       if (updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
       updatingDialogData = true;
 
       // Comprueba que el origen de datos sea del tipo correcto.
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       if (roofCladdProps == null)
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.Error;
       }
 
       // Comprueba que el origen de datos tiene propiedades de cubierta.
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       if (props == null)
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.Error;
       }
 
       UpdateDialogDataResult result;
@@ -178,7 +178,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         props.ValleyFlushingOffset = numValleyFlushingOffset.Value;
         props.ValleyFlushingThickness = numValleyFlushingThickness.Value;
 
-        result = UpdateDialogDataResult.DataValidated;
+        result = UpdateDialogDataResult.ToDataObject;
       }
 
       // Panel enabling runs in both directions, so after a load or a save each detail panel is

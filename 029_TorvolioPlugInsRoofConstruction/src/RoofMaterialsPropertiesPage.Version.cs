@@ -190,18 +190,18 @@ namespace Torvolio.PlugIns.RoofConstruction
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			object roof = this.Data;
 			if (!(roof is RoofStyleBaseProperties))
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Failure;
 			// The flag stays set while the result is decided, so any event raised in that time is
 			// not handled as a new edit.
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.NotUpdated;
 			else
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Success;
 			this.updatingDialogData = false;
 			return result;
 		}

@@ -255,7 +255,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
 
             this.updatingDialogData = true;
             RoofStyleBaseProperties dat = this.Data as RoofStyleBaseProperties;
@@ -264,7 +264,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // The flag has to be cleared before this early return, or every later call would
                 // return None.
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Returned;
             }
 
             //Enable Panel
@@ -318,7 +318,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 rs.InitCreasesOfSection();
                 rs.SetParents();
                 rs.CalcCreases();
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Saved;
             }
             this.updatingDialogData = false;
             return result;

@@ -379,12 +379,12 @@ namespace Torvolio.PlugIns.RoofConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NothingToDo;
             this.updatingDialogData = true;
 
             UpdateDialogDataResult result;
             if (updateDialogData)
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.ValidationError;
             else
                 result = UpdateDialogDataResult.UpdateDialog;
 

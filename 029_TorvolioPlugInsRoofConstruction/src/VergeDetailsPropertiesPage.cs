@@ -122,7 +122,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			// which would otherwise call back into this method and into RafterDistanceChanged.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			}
 			updatingDialogData = true;
 			// Data must be a RoofStyleBaseProperties here; any other type throws instead of
@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// The flag must be cleared on this early return, or every later update would be
 				// skipped.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 			UpdateDialogDataResult result;
 			if (updateDialogData == false)
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				{
 					vdp.HeadType = PurlinHeadType.Circle1;
 				}
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataUpdated;
 			}
 			// Runs after both directions so the overhang field is editable only while the overhang
 			// option is selected.

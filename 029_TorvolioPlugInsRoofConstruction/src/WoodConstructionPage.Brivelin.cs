@@ -82,14 +82,14 @@ namespace Torvolio.PlugIns.RoofConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NothingUpdate;
             updatingDialogData = true;
 
             RoofStyleBaseProperties prop = Data as RoofStyleBaseProperties;
             if (prop == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Fail;
             }
 
             UpdateDialogDataResult result;
@@ -143,7 +143,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                     }
                 }
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Ok;
             }
             updatingDialogData = false;
             return result;

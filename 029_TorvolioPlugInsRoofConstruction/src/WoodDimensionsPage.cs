@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Unchanged;
 
 			// The flag is raised before any editor value is set, so change handlers triggered by
 			// this method see it and stay quiet.
@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if (roofStyle == null)
 			{
 				this.updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 
 			if (!updateDialogData)
@@ -309,7 +309,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				}
 				// A write-back returns UpdateOk, while a load returns FullUpdateOk. Callers can
 				// tell the two directions apart by this result.
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.UpdateOk;
 			}
 
 			// The guard is cleared only after every value is written, so the style is never

@@ -77,13 +77,13 @@ namespace Torvolio.PlugIns.DxfImport
 			// ApplyScaling or FireUpdateDialog cannot start another one.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Cancelled;
 			}
 			
 			AcadDrawingProperties props = Data as AcadDrawingProperties;
 			if (props == null)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Invalid;
 			}
 
 			// Set only after Data was validated, so an Invalid return never leaves the flag set.
@@ -100,14 +100,14 @@ namespace Torvolio.PlugIns.DxfImport
 				{
 					m_SymbolProps.ApplyScaling(props.ScaleX, props.ScaleY);
 				}
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.ValueChanged;
 			}
 			else
 			{
 				// Reverse direction: the controls show the stored factors.
 				m_NumScalingX.Value = props.ScaleX;
 				m_NumScalingY.Value = props.ScaleY;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.Success;
 			}
 					
 			updatingDialogData = false;

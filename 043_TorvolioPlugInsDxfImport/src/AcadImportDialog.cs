@@ -134,13 +134,13 @@ public class AcadImportDialog : CyDialog
         // events that call back here.
         if (updatingDialogData)
         {
-            return UpdateDialogDataResult.NoOperation;
+            return UpdateDialogDataResult.NoChanges;
         }
 
         AcadImportData acadImportData = base.Data as AcadImportData;
         if (acadImportData == null)
         {
-            return UpdateDialogDataResult.DataInvalid;
+            return UpdateDialogDataResult.Error;
         }
 
         updatingDialogData = true;
@@ -150,7 +150,7 @@ public class AcadImportDialog : CyDialog
         if (updateDialogData)
         {
             Preview();
-            result = UpdateDialogDataResult.DataValidated;
+            result = UpdateDialogDataResult.DataChanged;
         }
         else
         {

@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             if (this.baseRectRoundedProps == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.NotFilled;
             }
 
             this.updatingDialogData = true;
@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.Graphics2D
                 // reads the radii from them.
                 this.Redraw();
 
-                updateResult = UpdateDialogDataResult.DataValidated;
+                updateResult = UpdateDialogDataResult.OK;
             }
 
             // Per-corner editing is possible only when rounding is on and the shared radius is

@@ -137,10 +137,10 @@ namespace Torvolio.PlugIns.Graphics2D {
 			// Writing the editors raises their ValueChanged handlers, which call back here; this
 			// flag makes those nested calls return at once.
 			if( updatingDialogData ) {
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.UpdatedOk;
 			}
 			if( data == null ) {
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Failed;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -155,7 +155,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 				data.Height = numHeight.Value;
 				// The cast truncates, so 5.7 is stored as 5.
 				data.NumSegments = ( int ) numSegments.Value;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.UpdateSuccessful;
 			}
 			updatingDialogData = false;
 

@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			// change events, and the radio handlers return early while this flag is set.
 			if(this.updatingDialogData == true)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			}
 			Image2DProperties image2DProps = this.Data as Image2DProperties;
 			// Returning Error here happens before the flag is set, so later calls still run
@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			if(image2DProps == null)
 			{
 				// no properties!
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				image2DProps.Height = this.numHeight.Value;
 				image2DProps.KeepAspectRatio = this.chkKeepAspectRatio.Checked;
 				image2DProps.KeepWidth = this.optKeepWidth.Checked;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.PageRestart;
 			}
 			// udjust witdh / height if we keep the aspect ratio
 			if(ResizeImageProps(image2DProps) == true)

@@ -144,11 +144,11 @@ public class Line2DPropertyPage : CyUserDialogPage
 		// this method.
 		if (updatingDialogData)
 		{
-			return UpdateDialogDataResult.NoOperation;
+			return UpdateDialogDataResult.None;
 		}
 		if (!(base.Data is Line2DProperties line2DProperties))
 		{
-			return UpdateDialogDataResult.DataTypeInvalid;
+			return UpdateDialogDataResult.Error;
 		}
 		updatingDialogData = true;
 		UpdateDialogDataResult result;
@@ -227,7 +227,7 @@ public class Line2DPropertyPage : CyUserDialogPage
 			{
 				line2DProperties.ArrowType = LineArrowType.NoArrow;
 			}
-			result = UpdateDialogDataResult.DataValidated;
+			result = UpdateDialogDataResult.DataChanged;
 		}
 		// These states are refreshed in both directions, so loading and saving leave the controls
 		// consistent.

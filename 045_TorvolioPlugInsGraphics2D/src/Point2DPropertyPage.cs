@@ -10,9 +10,9 @@ namespace Torvolio.PlugIns.Graphics2D
       // Guards against re-entry while controls are being set, since setting them can raise change
       // events that call back here.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.Nothing;
       if (!(this.Data is Point2DProperties data))
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.NoData;
       this.updatingDialogData = true;
       UpdateDialogDataResult dialogDataResult;
       // False loads the dialog from the data; true writes the controls back to the data.
@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.Graphics2D
         data.DrawingType = this.optCross.Checked ? PointDrawingType.CrossMark : PointDrawingType.PointMark;
         data.MarkerProps.MarkerColor = this.colColor.Color;
         data.Diameter = this.numDiameter.Value;
-        dialogDataResult = UpdateDialogDataResult.DataValidated;
+        dialogDataResult = UpdateDialogDataResult.Updated;
       }
       this.updatingDialogData = false;
       // The diameter only applies to point marks, so it is disabled for crosses; this runs in both

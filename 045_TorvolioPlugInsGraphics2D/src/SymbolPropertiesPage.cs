@@ -77,10 +77,10 @@ namespace Torvolio.PlugIns.Graphics2D
 		{
 			// Guards against re-entry, because setting control values below raises change events
 			// that would call back into this method.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (updatingDialogData) return UpdateDialogDataResult.None;
 
 			symbolProps = Data as SymbolProperties;
-			if (symbolProps == null) return UpdateDialogDataResult.DataTypeInvalid;
+			if (symbolProps == null) return UpdateDialogDataResult.ErrorLoadingData;
 
 			updatingDialogData = true;
 
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.Graphics2D
 				symbolProps.KeepWidth = optKeepWidth.Checked;
 				symbolProps.ObjectName = txtObjecName.Text;
 				UpdatePreview();
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.GetDialogDataOk;
 			}
 			// Runs in both directions so the dependent dimension is recomputed and shown in the
 			// editors.

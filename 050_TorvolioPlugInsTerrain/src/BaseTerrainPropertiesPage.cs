@@ -103,14 +103,14 @@ namespace Torvolio.Plugins.Terrain
             // values again.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
 
             BaseTerrainProperties baseTerrainProperties = Data as BaseTerrainProperties;
 
             if (baseTerrainProperties == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
             }
 
             // The finally block clears the flag even if a copy throws, so later updates are not
@@ -143,7 +143,7 @@ namespace Torvolio.Plugins.Terrain
                     // The segment editor has zero decimal places and a minimum of 1, so the cast
                     // to int loses nothing and yields at least 1.
                     baseTerrainProperties.Segments = (int)numSegments.Value;
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.UpdateDialogData;
                 }
                 // This runs in both directions, so the height editor's enabled state always
                 // follows the auto-height box.

@@ -109,7 +109,7 @@ namespace Torvolio.Plugins.Terrain
 			// This flag guards against re-entry when setting control values raises change events
 			// that call back into this method.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Unchanged;
 
 			updatingDialogData = true;
 			if (estateProps == null)
@@ -117,7 +117,7 @@ namespace Torvolio.Plugins.Terrain
 				// The flag is cleared before this early return so that later updates are not all
 				// reported as NoOperation.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Invalid;
 			}
 
 			UpdateDialogDataResult result;
@@ -136,7 +136,7 @@ namespace Torvolio.Plugins.Terrain
 				#region Update data from controls
 				estateProps.ObjectName	= textBoxName.Text;
 				estateProps.SegmentLength = numericEditorSegmentLength.Value;
-				result			= UpdateDialogDataResult.DataValidated;
+				result			= UpdateDialogDataResult.SubObjectChanged;
 				#endregion
 			}
 

@@ -98,12 +98,12 @@ namespace Torvolio.PlugIns.Terrain {
             // Setting the controls below fires their change handlers. Those handlers return early
             // while this flag is set, so it must be cleared on every exit path.
             if (updatingDialogData) {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NothingUpdated;
             }
             updatingDialogData = true;
             if (ah == null) {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Disable;
             }
             UpdateDialogDataResult result;
             if (!updateDialogData) {
@@ -113,14 +113,14 @@ namespace Torvolio.PlugIns.Terrain {
                 // A segment length within 0.00001 of zero is shown as 0.5 instead.
                 ad.Value = Util.Abs(ah.SegmentLength) > 0.00001 ? ah.SegmentLength : 0.5;
                 af.Checked = ah.Create;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Update;
             } else {
                 ah.ProfileType = (ProfileType)v.SelectedIndex;
                 ah.SegmentLength = ad.Value;
                 ah.Create = af.Checked;
                 ah.Height = f.Value;
                 ah.Width = d.Value;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Changed;
             }
 
             // These steps run in both directions. The complex-profile group is enabled only for

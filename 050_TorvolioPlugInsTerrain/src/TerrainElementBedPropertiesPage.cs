@@ -122,7 +122,7 @@ namespace Torvolio.Plugins.Terrain
 			// back here, and the flag makes such nested calls return at once.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NotUpdated;
 			}
 			updatingDialogData = true;
 			var props = this.Data as TerrainElementBedProperties;
@@ -131,10 +131,10 @@ namespace Torvolio.Plugins.Terrain
 				// The flag must be cleared before every return, or all later updates would be
 				// refused as nested.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 
-			var result = UpdateDialogDataResult.NoOperation;
+			var result = UpdateDialogDataResult.NotUpdated;
 			// With false, values go from the properties into the controls. With true, they go from
 			// the controls back into the properties. Area and volume never go back.
 			if (!updateDialogData)
@@ -142,14 +142,14 @@ namespace Torvolio.Plugins.Terrain
 				numHeight.Value = props.Height;
 				numHeightBelowGround.Value = props.HeightBelowGround;
 				txtName.Text = props.ObjectName;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.Updated;
 			}
 			else
 			{
 				props.Height = this.numHeight.Value;
 				props.HeightBelowGround = this.numHeightBelowGround.Value;
 				props.ObjectName = this.txtName.Text;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Changed;
 			}
 
 			updatingDialogData = false;

@@ -123,7 +123,7 @@ namespace Torvolio.Plugins.Terrain
 			// Nested calls return at once.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NotUpdated;
 			}
 			updatingDialogData = true;
 			var props = this.Data as TerrainElementPathProperties;
@@ -132,10 +132,10 @@ namespace Torvolio.Plugins.Terrain
 				// The flag must be cleared before every return, or all later updates would be
 				// refused as nested.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 
-			var result = UpdateDialogDataResult.NoOperation;
+			var result = UpdateDialogDataResult.NotUpdated;
 			// With false, values go from the properties into the controls. With true, they go back
 			// into the properties. The width editor accepts values from 0.1 to 500000, so the
 			// width written back stays within that range.
@@ -145,7 +145,7 @@ namespace Torvolio.Plugins.Terrain
 				numHeight.Value = props.Height;
 				numHeightBelowGround.Value = props.HeightBelowGround;
 				txtName.Text = props.ObjectName;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.Updated;
 			}
 			else
 			{
@@ -153,7 +153,7 @@ namespace Torvolio.Plugins.Terrain
 				props.Height = this.numHeight.Value;
 				props.HeightBelowGround = this.numHeightBelowGround.Value;
 				props.ObjectName = this.txtName.Text;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Changed;
 			}
 
 			updatingDialogData = false;

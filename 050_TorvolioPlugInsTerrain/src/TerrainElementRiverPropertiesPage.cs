@@ -308,7 +308,7 @@ namespace Torvolio.Plugins.Terrain
             // Guards against re-entry, since setting a control value here can raise change events
             // that call back into this method.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoChange;
 
             updatingDialogData = true;
 
@@ -318,7 +318,7 @@ namespace Torvolio.Plugins.Terrain
                 // The flag must be cleared on every exit, otherwise all later updates would return
                 // NoOperation.
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
             }
 
             UpdateDialogDataResult result;
@@ -338,7 +338,7 @@ namespace Torvolio.Plugins.Terrain
                 page.Height = (double)numHeight.Value;
                 page.HeightBelowGround = (double)numHeightBelowGround.Value;
                 page.ObjectName = txtName.Text;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.UpdatedData;
             }
 
             updatingDialogData = false;

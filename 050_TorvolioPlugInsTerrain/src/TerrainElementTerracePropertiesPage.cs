@@ -91,7 +91,7 @@ namespace Torvolio.Plugins.Terrain
         {
             // Only update, if not already done.
             if (updatingDialogData == true)
-                return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+                return Torvolio.CyGUI.Base.UpdateDialogDataResult.Continue;
 
             updatingDialogData = true;
 
@@ -101,10 +101,10 @@ namespace Torvolio.Plugins.Terrain
                 // Clear the flag before leaving, or every later update would return NoOperation
                 // without doing anything.
                 updatingDialogData = false;
-                return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid;
+                return Torvolio.CyGUI.Base.UpdateDialogDataResult.Error;
             }
 
-            var result = Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+            var result = Torvolio.CyGUI.Base.UpdateDialogDataResult.Continue;
 
             if (updateDialogData == false)
             {
@@ -112,7 +112,7 @@ namespace Torvolio.Plugins.Terrain
                 numHeight.Value = terraceProps.Height;
                 numHeightBelowGround.Value = terraceProps.HeightBelowGround;
                 txtName.Text = terraceProps.ObjectName;
-                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
+                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.UpdateControls;
             }
             else
             {
@@ -120,7 +120,7 @@ namespace Torvolio.Plugins.Terrain
                 terraceProps.Height = numHeight.Value;
                 terraceProps.HeightBelowGround = numHeightBelowGround.Value;
                 terraceProps.ObjectName = txtName.Text;
-                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
+                result = Torvolio.CyGUI.Base.UpdateDialogDataResult.Update;
             }
 
             updatingDialogData = false;

@@ -236,7 +236,7 @@ namespace Torvolio.Plugins.Terrain
             // turns such a nested call into a NoOperation instead of a second copy.
             if (base.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Error;
             }
             base.updatingDialogData = true;
             TerrainElementWaterProperties data = base.Data as TerrainElementWaterProperties;
@@ -245,7 +245,7 @@ namespace Torvolio.Plugins.Terrain
                 // The flag must be cleared on every return, or all later updates would stop with
                 // NoOperation.
                 base.updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Warning;
             }
             UpdateDialogDataResult result;
             if (updateDialogData)
@@ -253,7 +253,7 @@ namespace Torvolio.Plugins.Terrain
                 data.Height = this.numHeight.Value;
                 data.HeightBelowGround = this.numHeightBelowGround.Value;
                 data.ObjectName = this.txtName.Text;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Update;
             }
             else
             {

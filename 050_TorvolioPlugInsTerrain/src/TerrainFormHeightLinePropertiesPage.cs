@@ -89,7 +89,7 @@ namespace Torvolio.Plugins.Terrain
             // Setting numHeight or numSegments below raises ValueChanged, which calls back here;
             // NoOperation ends that recursion.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NotUpdated;
 
             updatingDialogData = true;
 
@@ -97,7 +97,7 @@ namespace Torvolio.Plugins.Terrain
             if (props == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
             }
             UpdateDialogDataResult result;
             // false fills controls from props; true reads controls back.
@@ -109,7 +109,7 @@ namespace Torvolio.Plugins.Terrain
                     Vector3 ptold = props.Points[_Cur_Point_Select];
                     numHeight.Value = ptold.z;
                 }
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Updated;
             }
             else
             {
@@ -130,7 +130,7 @@ namespace Torvolio.Plugins.Terrain
                         }
                     }
                 }
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Recomputed;
             }
 
             ModifyGroupBoxParameters();

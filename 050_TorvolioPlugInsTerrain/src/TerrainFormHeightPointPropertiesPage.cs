@@ -73,7 +73,7 @@ namespace Torvolio.Plugins.Terrain
             // Control changes made below raise events that call back here; the flag stops that
             // recursion.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NotUpdated;
 
             updatingDialogData = true;
 
@@ -81,7 +81,7 @@ namespace Torvolio.Plugins.Terrain
             if (props == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
             }
             UpdateDialogDataResult result;
             // false fills the editors from props.Point; true writes the editors back into it.
@@ -90,14 +90,14 @@ namespace Torvolio.Plugins.Terrain
                 numX.Value = props.Point.x;
                 numY.Value = props.Point.y;
                 numHeight.Value = props.Point.z;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Updated;
             }
             else
             {
                 props.Point.x = numX.Value;
                 props.Point.y = numY.Value;
                 props.Point.z = numHeight.Value;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Recomputed;
             }
 
             updatingDialogData = false;

@@ -398,14 +398,14 @@ namespace Torvolio.CyCore
 			// Event on property changed is raised everytime -> ignore
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Ignored;
 			}
 
 			// sanity check
 			DocumentData documentData = Data as DocumentData;
 			if (documentData == null)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 
 			// An exception between here and the reset leaves the flag set, and every later update
@@ -422,7 +422,7 @@ namespace Torvolio.CyCore
 
 				this.txtLastEditUser.Text = documentData.LastEditUser;
 				this.dateTimePicker1.Value = documentData.LastEditDate;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.Changed;
 			}
 			else
 			{
@@ -431,7 +431,7 @@ namespace Torvolio.CyCore
 
 				documentData.LastEditUser = this.txtLastEditUser.Text;
 				documentData.LastEditDate = this.dateTimePicker1.Value;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Updated;
 			}
 
 			// Update finished

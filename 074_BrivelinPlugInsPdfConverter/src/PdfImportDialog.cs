@@ -92,13 +92,13 @@ namespace Brivelin.PlugIns.PdfConverter
     {
       if (updatingDialogData)
       {
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.UpdateNotNeeded;
       }
 
       PdfImportData importInfo = this.Data as PdfImportData;
       if (importInfo == null)
       {
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.NoChange;
       }
       updatingDialogData = true;
 
@@ -106,7 +106,7 @@ namespace Brivelin.PlugIns.PdfConverter
 
       if (updateDialogData)
       {
-        rslt = UpdateDialogDataResult.DataValidated;
+        rslt = UpdateDialogDataResult.Updated;
       }
       else
       {

@@ -43,12 +43,12 @@ namespace Torvolio.PlugIns.Quantities.Tests
             Assert.True(props.IsNew);
 
             check.Checked = false;
-            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.DataValidated, page.Update(true));
+            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.InData, page.Update(true));
             Assert.False(props.IsEnclosed);
             Assert.False(props.IsNew);
 
             page.SetDataReference(new ApartmentProperties());
-            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid, page.Update(false));
+            Assert.Equal(CyGUI.Base.UpdateDialogDataResult.Error, page.Update(false));
         }
 
         static void AddRoom(BStory story, string name, double width, double depth)

@@ -111,12 +111,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
       // back into this method.
       if (this.updatingDialogData)
       {
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
       }
       BaseWallProperties baseWallProperties = base.Data as BaseWallProperties;
       if (baseWallProperties == null)
       {
-        return UpdateDialogDataResult.DataInvalid;
+        return UpdateDialogDataResult.Error;
       }
       this.updatingDialogData = true;
       UpdateDialogDataResult result;
@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
           // width typed here.
           this.baseLayoutProps.AdjustLayout(baseWallProperties.Thickness);
         }
-        result = UpdateDialogDataResult.DialogUpdated;
+        result = UpdateDialogDataResult.DialogDataUpdated;
       }
       else
       {

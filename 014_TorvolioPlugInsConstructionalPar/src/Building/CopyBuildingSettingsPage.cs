@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             // Re-entrancy guard: writing control values below raises change events that call back
             // into this method.
             if(updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			updatingDialogData = true;
 
 			UpdateDialogDataResult result;
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 
 				settings.MaximizeView = chkMaxView.Checked;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.SettingsChanged;
 			}
 			else
 			{
@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 					optOtherProject.Checked = settings.ChangeProject;
 				}
 				chkMaxView.Checked = settings.MaximizeView;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.ChangesDetected;
 			}
 
             AECManager.GetEnvironment(Doc);

@@ -117,7 +117,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         {
             if (updatingDialogData == true)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
             updatingDialogData = true;
             UpdateDialogDataResult Result;
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                     }
                 }
                 m_settings.MaximizeView = chkMaxView.Checked;
-                Result = UpdateDialogDataResult.DataValidated;
+                Result = UpdateDialogDataResult.Applyable;
              }
             else
             {

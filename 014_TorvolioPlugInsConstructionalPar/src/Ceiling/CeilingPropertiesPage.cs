@@ -111,11 +111,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     {
       // Guards against re-entry from control change events raised while values are being copied.
       if(updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
 
       var data = Data as Torvolio.CaltaRa.Elements.Ceiling.BaseCeilingProperties;
       if(data == null)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.NoChanges;
 
       updatingDialogData = true;
 
@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
         data.UseMaterialFillProps = chkUseMaterialFillProps.Checked;
         if(layoutProperties != null)
           layoutProperties.AdjustLayout(data.Thickness);
-        rslt = UpdateDialogDataResult.DataValidated;
+        rslt = UpdateDialogDataResult.DataUpdated;
       }
       else
       {

@@ -246,11 +246,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
 
             BaseChimneyProperties props = this.Data as BaseChimneyProperties;
             if (props == null)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NotSupported;
 
             updatingDialogData = true;
 
@@ -288,7 +288,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
                 props.UseSymbol = chkWithSymbol.Checked;
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.UpdateObject;
             }
             else
             {

@@ -146,11 +146,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 			// This is a re-entry guard: it is set while this method or the material selector is
 			// pushing values, so control events raised then are ignored.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.DataValidated;
+				return UpdateDialogDataResult.NoError;
 
 			BaseFloorProperties floorProps = base.Data as BaseFloorProperties;
 			if (floorProps == null)
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.ErrorSetData;
 
 			// Setting edtHeight below raises edtHeight_TextChanged, which adjusts the layout
 			// again; the flag keeps the nested calls from writing back half-loaded values.
@@ -168,7 +168,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 				if (this._uiLayoutProps != null)
 					this._uiLayoutProps.AdjustLayout(floorProps.Thickness);
 				
-				res = UpdateDialogDataResult.DataValidated;
+				res = UpdateDialogDataResult.Success;
 			}
 			else
 			{
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Floor
 					this.edtHeight.Value = floorProps.Thickness;
 				this.chkCreateInnerCladding.Checked = floorProps.BuildInternalCladding;
 				this.chkUseMaterialFillProps.Checked = floorProps.UseMaterialFillProps;
-				res = UpdateDialogDataResult.DataValidated;
+				res = UpdateDialogDataResult.DataUpdated;
 			}	
 			this.updatingDialogData = false;
 			return res;

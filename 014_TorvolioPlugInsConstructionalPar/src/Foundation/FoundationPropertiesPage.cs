@@ -193,10 +193,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
       // Writing the editors can raise change events that call back in here; the flag turns that
       // call into a no-op.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
       BaseFoundationProperties data = this.Data as BaseFoundationProperties;
       if (data == null)
-        return UpdateDialogDataResult.DataInvalid;
+        return UpdateDialogDataResult.Failed;
       this.updatingDialogData = true;
       UpdateDialogDataResult updateDialogDataResult;
       if (updateDialogData)
@@ -206,7 +206,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         // The layout is resized to the new thickness so both stay in agreement.
         if (this.layoutProperties != null)
           this.layoutProperties.AdjustLayout(data.Thickness);
-        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+        updateDialogDataResult = UpdateDialogDataResult.DataChanged;
       }
       else
       {
@@ -220,7 +220,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         else
           this.edtThickness.Value = data.Thickness;
         this.edtLevel.Value = data.Level;
-        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+        updateDialogDataResult = UpdateDialogDataResult.Updated;
       }
       this.updatingDialogData = false;
       return updateDialogDataResult;

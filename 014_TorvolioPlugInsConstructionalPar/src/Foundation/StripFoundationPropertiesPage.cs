@@ -195,10 +195,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     {
       // Reentry guard: editor changes made below can call this method again.
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
       BaseStripFoundationProperties data = this.Data as BaseStripFoundationProperties;
       if (data == null)
-        return UpdateDialogDataResult.DataInvalid;
+        return UpdateDialogDataResult.Failed;
       this.updatingDialogData = true;
       UpdateDialogDataResult updateDialogDataResult;
       if (updateDialogData)
@@ -212,7 +212,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         // differed all end up the same.
         foreach (LineProperties wallFaceLineProp in data.WallFaceLineProps)
           wallFaceLineProp.CopyValuesFrom((CyDialogData) this.prvLineProperties.LineProperties);
-        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+        updateDialogDataResult = UpdateDialogDataResult.DataChanged;
       }
       else
       {
@@ -229,7 +229,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
         // stay apart from the data until they are applied.
         this.prvLineProperties.LineProperties.CopyValuesFrom((CyDialogData) data.WallFaceLineProps[0]);
         this.edtHeight.Value = data.Height;
-        updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+        updateDialogDataResult = UpdateDialogDataResult.Updated;
       }
       this.updatingDialogData = false;
       return updateDialogDataResult;

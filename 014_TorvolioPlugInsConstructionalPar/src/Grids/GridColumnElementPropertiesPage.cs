@@ -81,12 +81,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Undefined;
             BaseGridColumnElementProperties props = this.Data as BaseGridColumnElementProperties;
             if (props == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.NoDataSet;
             // Stays Failed if an exception is thrown. The exception is logged, not rethrown.
-            UpdateDialogDataResult returnCode = UpdateDialogDataResult.DataInvalid;
+            UpdateDialogDataResult returnCode = UpdateDialogDataResult.Failed;
             updatingDialogData = true;
             try
             {
@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.Width;
                     props.BorderRight = nBorder.Value;
                     props.IgnoreOpenings = chkIgnoreOpenings.Checked;
-                    returnCode = UpdateDialogDataResult.DataValidated;
+                    returnCode = UpdateDialogDataResult.Success;
                 }
                 else
                 {
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     nHeight.Value = props.Height;
                     chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.ResizeAll;
                     chkIgnoreOpenings.Checked = props.IgnoreOpenings;
-                    returnCode = UpdateDialogDataResult.DataValidated;
+                    returnCode = UpdateDialogDataResult.User;
                 }
             }
             catch (Exception ex)

@@ -112,12 +112,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Undefined;
             BaseGridRowElementProperties props = this.Data as BaseGridRowElementProperties;
             if (props == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.NoDataSet;
             // Stays Failed if an exception is thrown. The exception is logged, not rethrown.
-            UpdateDialogDataResult returnCode = UpdateDialogDataResult.DataInvalid;
+            UpdateDialogDataResult returnCode = UpdateDialogDataResult.Failed;
             updatingDialogData = true;
             try
             {
@@ -132,7 +132,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.Width;
                     props.BorderTop = numBorder.Value;
                     props.IgnoreOpenings = chkIgnoreOpenings.Checked;
-                    returnCode = UpdateDialogDataResult.DataValidated;
+                    returnCode = UpdateDialogDataResult.Success;
                 }
                 else
                 {
@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.ResizeAll;
                     numBorder.Value = props.BorderTop;
                     chkIgnoreOpenings.Checked = props.IgnoreOpenings;
-                    returnCode = UpdateDialogDataResult.DataValidated;
+                    returnCode = UpdateDialogDataResult.User;
                 }
             }
             catch (Exception ex)

@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 		{
 			// Setting the combo items or the editor values raises events that call back into this
 			// method. The flag turns those nested calls into no-ops that return Undefined.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (updatingDialogData) return UpdateDialogDataResult.Undefined;
 
 			updatingDialogData = true;
 			UpdateDialogDataResult returnCode;
@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 						// LayoutChanged take effect here.
 						updateAll();
 					}
-					returnCode = UpdateDialogDataResult.DataValidated;
+					returnCode = UpdateDialogDataResult.Success;
 				}
 				else
 				{
@@ -176,7 +176,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
 					// Setting the index raises SelectedIndexChanged, which loads the chosen layer
 					// into the editors.
 					cboLayer.SelectedIndex = lastLayoutIndex;
-					returnCode = UpdateDialogDataResult.DataValidated;
+					returnCode = UpdateDialogDataResult.User;
 				}
 				layoutProperties.UpdateLayoutChanges();
 				updateLayoutPreview();

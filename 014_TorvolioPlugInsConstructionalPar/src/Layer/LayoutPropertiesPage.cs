@@ -66,10 +66,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData) 
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoAction;
             layoutPropertiesObject = Data as BaseLayoutProperties;
             if (layoutPropertiesObject == null) 
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
             updatingDialogData = true;
             UpdateDialogDataResult updateDialogDataResult;
             try
@@ -78,10 +78,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Layer
                 // direction reports Updated with nothing to do.
                 if (updateDialogData)
                 {
-                    updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+                    updateDialogDataResult = UpdateDialogDataResult.Updated;
                     return updateDialogDataResult;
                 }
-                updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+                updateDialogDataResult = UpdateDialogDataResult.Changed;
                 // Control values are written with FillData(false); on finishing the page,
                 // FillData(true) is used instead.
                 layoutControl.UpdateDialogData(false);

@@ -49,10 +49,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Measurement
         {
             // Guards against re-entry, because setting control values below raises change events
             // that lead back here.
-            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData) return UpdateDialogDataResult.NoAction;
             MeasureMultiProperties multiMeasureProps = Data as MeasureMultiProperties;
             if (multiMeasureProps == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
             updatingDialogData = true;
             try
             {
@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Measurement
                     chkMeasureOverall.Checked =
                         multiMeasureProps.DisplayOptions.HasFlag(MultiMeasureDisplayOptions.Sum);
 
-                    return UpdateDialogDataResult.DataValidated;
+                    return UpdateDialogDataResult.Changed;
                 }
                 // Cleared first, so unchecked boxes remove their flags rather than keeping old
                 // ones.
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Measurement
 
                 multiMeasureProps.DistanceBetween = numDistBetween.Value;
                 multiMeasureProps.InnerDistance = numInnerDistance.Value;
-                return UpdateDialogDataResult.DataValidated;
+                return UpdateDialogDataResult.Updated;
             }
             finally
             {

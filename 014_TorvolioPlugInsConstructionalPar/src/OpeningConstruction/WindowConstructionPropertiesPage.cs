@@ -109,13 +109,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 			// otherwise bring the code back here.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Cancelled;
 			}
 
 			WindowConstructionProperties props = Data as WindowConstructionProperties;
 			if (props == null)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Failed;
 			}
 
 			// The flag is cleared at the end only on the normal path; an exception in between
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 				props.ParapetHeight = this.edtParapetHeight.Value;
 				props.ConstructionFile = this.catalogFileSelector.File;
 				this.constructionControl.UpdateSketch(true);
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.ControlsToDialogValues;
 			}
 			else
 			{

@@ -241,10 +241,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData) {
             if (updatingDialogData) {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
             if (elementsProps == null) {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
             }
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -316,7 +316,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 UpdateControlStates();
                 NotifyShutterSupportChanges(oldHeight, oldLeaveHeight, oldShutterType);
                 UpdatePreview();
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataUpdated;
             } else {
                 pick3DObject.Path = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
                 optShutterType.CheckedIndex = elementsProps.ShutterType == ShutterType.None ? 3 : elementsProps.ShutterType == ShutterType.None ? 2 : elementsProps.ShutterType == ShutterType.Porch ? 1 : 0;
@@ -347,7 +347,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 }
                 chkScaleObject.Checked = !elementsProps.ScaleShutterObject;
                 fileSelShutters.File = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.ControlsUpdated;
             }
             updatingDialogData = false;
             return result;

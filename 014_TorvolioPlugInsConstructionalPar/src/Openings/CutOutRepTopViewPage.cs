@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			if ( props == null )
 			{
 				// Data of the wrong type reports Initial, not NoChange.
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Initial;
 			}
 
 			// The flag is set before the result is built, so nested calls return early. It must be
@@ -115,14 +115,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			updatingDialogData = true;
 
 			// Initialisieren des Ergebnisses.
-			UpdateDialogDataResult res = UpdateDialogDataResult.NoOperation;
+			UpdateDialogDataResult res = UpdateDialogDataResult.NoChange;
 
 			// Wenn neue Daten übertragen werden sollen.
 			if ( updateDialogData )
 			{
 				// Update is reported only when the caller asks for the dialog to be refreshed.
 				// Otherwise the result stays NoChange.
-				res = UpdateDialogDataResult.DataValidated;
+				res = UpdateDialogDataResult.Update;
 			}
 
 			updatingDialogData = false;

@@ -91,12 +91,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoChange;
             }
             BaseDoorProperties baseDoorProperties = Data as BaseDoorProperties;
             if (baseDoorProperties == null)
             {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
             }
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -119,7 +119,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 baseDoorProperties.FrameWidth = numFrameWidth.Value;
                 baseDoorProperties.FrameDepth = numFrameDepth.Value;
                 baseDoorProperties.RevealDepth = numRevealDepth.Value;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataUpdated;
             }
             else
             {

@@ -57,12 +57,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings {
 			// The flag is set while this method writes to the controls; their change events would
 			// otherwise re-enter here and copy half-updated control values back into the data.
 			if (updatingDialogData) {
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			}
 
 			DoorRepresentationProperties repProps = Data as DoorRepresentationProperties;
 			if (repProps == null) {
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.ErrorInvalidData;
 			}
 
 			updatingDialogData = true;
@@ -71,11 +71,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings {
 			if (updateDialogData) {
 				repProps.Open3D = chkOpen3D.Checked;
 				repProps.OpeningAngle = numOpeningAngle.Value;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Success;
 			} else {
 				chkOpen3D.Checked = repProps.Open3D;
 				numOpeningAngle.Value = repProps.OpeningAngle;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Update;
 			}
 			updatingDialogData = false;
 			return result;

@@ -568,7 +568,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // another type.
                 if (data == null)
                 {
-                    return UpdateDialogDataResult.DataInvalid;
+                    return UpdateDialogDataResult.Error;
                 }
                 // Set before any control is written, because writing controls raises ValueChanged
                 // and may call back in. Nested calls return None until the flag is cleared below.
@@ -622,9 +622,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 base.updatingDialogData = false;
                 // LoadDialogOnly when data was pushed into the controls, SaveDialogOnly when
                 // controls were written back to data.
-                return (!updateDialogData ? UpdateDialogDataResult.NoOperation : UpdateDialogDataResult.NoOperation);
+                return (!updateDialogData ? UpdateDialogDataResult.LoadDialogOnly : UpdateDialogDataResult.SaveDialogOnly);
             }
-            return UpdateDialogDataResult.NoOperation;
+            return UpdateDialogDataResult.None;
         }
     }
 }

@@ -72,12 +72,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
          // controls back into the data.
          if (updatingDialogData == true)
          {
-            return UpdateDialogDataResult.DataValidated;
+            return UpdateDialogDataResult.PartOfUpdate;
          }
          BaseHoleProperties props = this.Data as BaseHoleProperties;
          if ( props == null)
          {
-            return UpdateDialogDataResult.DataInvalid;
+            return UpdateDialogDataResult.Error;
          }
 
          updatingDialogData = true;
@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             props.ParapetHeight = edtParapetHeight.Value;
             props.ContourShape = (BaseHoleProperties.ContourType) optContourType.CheckedIndex;
 
-            result = UpdateDialogDataResult.DataValidated;
+            result = UpdateDialogDataResult.DataChanged;
          }
          else
          {// from data to page
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // values 0, 1 and 2 in that order.
             optContourType.CheckedIndex = (int) props.ContourShape;
 
-            result = UpdateDialogDataResult.DialogUpdated;
+            result = UpdateDialogDataResult.PageChanged;
          }
          ConfigPage (props);
          updatingDialogData = false;

@@ -63,13 +63,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
          // A nested call during an update is reported as part of it and changes nothing.
          if (updatingDialogData == true)
          {
-            return UpdateDialogDataResult.DataValidated;
+            return UpdateDialogDataResult.PartOfUpdate;
          }
 
          HoleRepresentationProperties repProps = Data as HoleRepresentationProperties;
          if (repProps == null)
          {
-            return UpdateDialogDataResult.DataInvalid;
+            return UpdateDialogDataResult.Error;
          }
 
          updatingDialogData = true;
@@ -80,11 +80,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
          {
             if (updateDialogData == true)
             {// from page to data
-               result = UpdateDialogDataResult.DataValidated;
+               result = UpdateDialogDataResult.DataChanged;
             }
             else
             {// from data to page
-               result = UpdateDialogDataResult.DialogUpdated;
+               result = UpdateDialogDataResult.PageChanged;
             }
 
             ConfigPage (repProps);

@@ -75,9 +75,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		{
 			// Setting control values below fires OnVisualSubParamChanged, which can call back into
 			// this method; the flag turns that re-entry into a no-op.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (updatingDialogData) return UpdateDialogDataResult.LoopProtection;
 			var data = this.Data as OpeningObjectProperties;
-			if (data == null) return UpdateDialogDataResult.DataTypeInvalid;
+			if (data == null) return UpdateDialogDataResult.TypeMismatch;
 
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -88,7 +88,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				// manual value is kept for when automatic is turned off.
 				data.ElementFloorOffset = this.numElementFloorOffset.Value;
 				data.AutoElementFloorOffset = this.chkAutoElementFloorOffset.Checked;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.FromDialogToData;
 			}
 			else
 			{

@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // reloading or reporting itself while it is being filled.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Unchanged;
             }
 
             // The page only works on BaseOpeningProperties. Any other Data, or null, gives Error
@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             BaseOpeningProperties openingProperties = Data as BaseOpeningProperties;
             if (openingProperties == null)
             {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
             }
 
             // This is set only after the data check, so an Error return leaves the flag clear and
@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 openingProperties.RabbetBottom = numRabbetBottom.Value;
                 // Every field is written and Modified is returned, even when nothing differs from
                 // the stored values.
-                updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+                updateDialogDataResult = UpdateDialogDataResult.Modified;
             }
             else
             {
@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 numRabbetBottom.Value = openingProperties.RabbetBottom;
                 // UpdatedByData tells the caller the controls now mirror the opening, not that the
                 // user changed anything.
-                updateDialogDataResult = UpdateDialogDataResult.DataValidated;
+                updateDialogDataResult = UpdateDialogDataResult.UpdatedByData;
             }
 
             // This runs while the flag is still set, so changing Enabled or the preview image is

@@ -63,12 +63,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// back into this method.
 			if (this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoUpdating;
 			}
 			SillProperties sillProperties = base.Data as SillProperties;
 			if (sillProperties == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.WrongPageIdentifier;
 			}
 			this.updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -88,7 +88,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				this.currentSill.Angle = this.edtAngle.Value;
 				this.currentSill.BottomUsesAngle = this.chkBottomUsesAngle.Checked;
 				this.currentSill.FrontOrthogonalToTop = this.chkFrontOrthogonalToTop.Checked;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Success;
 			}
 			else
 			{

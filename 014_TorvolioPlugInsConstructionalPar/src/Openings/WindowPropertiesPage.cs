@@ -108,11 +108,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoChange;
 
             BaseWindowProperties bwp = Data as BaseWindowProperties;
             if (bwp == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.InvalidDataObject;
 
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -124,7 +124,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 bwp.ParapetHeight = edtParapetHeight.Value;
                 bwp.LeftHinge = optHinge.CheckedIndex == 0;
                 bwp.ObjectFile = catalogFileSelector.File;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Apply;
             }
             else
             {
@@ -141,7 +141,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 catalogFileSelector.File = bwp.ObjectFile;
 
                 OnDialogDataChanged(bwp);
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Synchronized;
             }
             updatingDialogData = false;
             return result;

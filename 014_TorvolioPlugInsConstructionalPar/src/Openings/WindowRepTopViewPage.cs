@@ -206,7 +206,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			if (this.updatingDialogData)
 			{
 				// avoid recursion from sender like checkboxes, because distance num editor change (DataModelView - Controller Error)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoUpdateNeeded;
 			}
 
 			WindowRepresentationProperties winProps = this.Data as WindowRepresentationProperties;
@@ -214,12 +214,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				// Any Data that is not a WindowRepresentationProperties cancels the update and
 				// leaves both the controls and the data untouched.
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Canceled;
 			}
 
 			this.updatingDialogData = true;
 
-			UpdateDialogDataResult retValue = UpdateDialogDataResult.NoOperation;
+			UpdateDialogDataResult retValue = UpdateDialogDataResult.NoUpdateNeeded;
 			if (updateDialogData)
 			{
 				// The option sets hold plain int DataValues, 0 to 2 here and 0 to 3 for the
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
 				// Writing controls into the data reports PageDataCorrected. Writing the data into
 				// the controls reports DataValuesCorrected.
-				retValue = UpdateDialogDataResult.DataValidated;
+				retValue = UpdateDialogDataResult.PageDataCorrected;
 			}
 			else
 			{
@@ -270,7 +270,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				this.chkShowSillText.Checked = winProps.ShowSillText;
 				this.chkShowSillTextDimension.Checked = winProps.ShowSillTextDimension;
 				this.chkShowFinishedSillHeight.Checked = winProps.ShowFinishedSillHeight;
-				retValue = UpdateDialogDataResult.DataValidated;
+				retValue = UpdateDialogDataResult.DataValuesCorrected;
 			}
 			// Runs in both directions, so the dimension check box is enabled only while sill text
 			// is shown, whether the change came from the user or from the data.

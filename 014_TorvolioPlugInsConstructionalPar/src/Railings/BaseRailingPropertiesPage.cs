@@ -481,14 +481,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             // here, and while the flag is set those calls return NoDialogDataUpdated instead of
             // rebuilding the page and preview again.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoDialogDataUpdated;
             this.updatingDialogData = true;
             if (this.props == null)
             {
                 // The flag is cleared before this early return, so a page with no railing data
                 // does not stay locked.
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.PageNotInitialized;
             }
             UpdateDialogDataResult dialogDataUpdated;
 
@@ -748,7 +748,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                     ? ProfileType.Circle
                     : (this.poleBasicRect.Checked ? ProfileType.Rect : ProfileType.Profile2);
                 this.curSeg.Pole.SwapBaseDir = this.swapPoleBaseDir.Checked;
-                dialogDataUpdated = UpdateDialogDataResult.DialogUpdated;
+                dialogDataUpdated = UpdateDialogDataResult.DialogDataUpdated;
             }
             // The enable state below runs after both directions of the update, so the controls
             // always match the current data. When a control's Enabled is set more than once, the

@@ -224,14 +224,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			// loading.
 			if( updatingDialogData )
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			}
 
 			BaseSupportProperties suppProps = Data as BaseSupportProperties;
 
 			if( suppProps == null )
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 
 			updatingDialogData = true;
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 				suppProps.Depth = this.edtDepth.Value;
 				suppProps.Height = this.edtHeight.Value;
 
-				ret = UpdateDialogDataResult.DataValidated;
+				ret = UpdateDialogDataResult.Data;
 			}
 			else
 			{

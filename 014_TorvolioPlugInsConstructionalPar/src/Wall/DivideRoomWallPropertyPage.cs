@@ -53,12 +53,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // Guards against nested calls while a copy between the page and the data is running.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.DataValidated;
+                return UpdateDialogDataResult.Ok;
             }
 
             if (!(Data is BaseWallProperties Props))
             {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
             }
 
             updatingDialogData = true;
@@ -70,7 +70,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (updateDialogData)
             {
                 Props.WallFaceLineProps[0].CopyValuesFrom(prvLineProps.LineProperties);
-                okresult = UpdateDialogDataResult.DataValidated;
+                okresult = UpdateDialogDataResult.Update;
             }
             else
             {

@@ -37,10 +37,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // This guard stops recursion. Setting edtDistance.Value raises its change events,
             // which call back into this method.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.DataValidated;
+                return UpdateDialogDataResult.Ok;
             WallToolData data = this.Data as WallToolData;
             if (data == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
             this.updatingDialogData = true;
             UpdateDialogDataResult dialogDataResult;
             // A true value copies the editor value into the data. A false value shows the data's
@@ -48,12 +48,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (updateDialogData)
             {
                 data.ParallelDistance = this.edtDistance.Value;
-                dialogDataResult = UpdateDialogDataResult.DataValidated;
+                dialogDataResult = UpdateDialogDataResult.Updated;
             }
             else
             {
                 this.edtDistance.Value = data.ParallelDistance;
-                dialogDataResult = UpdateDialogDataResult.NoOperation;
+                dialogDataResult = UpdateDialogDataResult.Reflected;
             }
             this.updatingDialogData = false;
             return dialogDataResult;

@@ -208,11 +208,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// This guard stops re-entry: setting control values below raises change events that
 			// would call back into this method.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.DataValidated;
+				return UpdateDialogDataResult.Succeeded;
 
 			BaseWallProperties dialogData = this.Data as BaseWallProperties;
 			if (dialogData == null)
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Failed;
 
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -273,7 +273,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						this.layout.AdjustLayout(dialogData.Thickness);
 					}
 
-					result = UpdateDialogDataResult.DataInvalid;
+					result = UpdateDialogDataResult.WritePropertiesWarning;
 				}
 				else
 				{
@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					prvRevealLine.LineProperties.CopyValuesFrom(dialogData.RevealLineProps);
 					prvRevealLine.Invalidate();
 
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.ValidDataWarning;
 				}
 				
 				// Runs on both read and write, so the centre line shift always follows the

@@ -234,7 +234,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
 
             updatingDialogData = true;
 
@@ -242,7 +242,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
             if (props == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
             }
 
             UpdateDialogDataResult result;
@@ -256,7 +256,7 @@ namespace Torvolio.PlugIns.SolarPlants.Export
                     if (item.Checked)
                         props.PlantsToExport.Add((string)item.Tag);
                 }
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataUpdated;
             }
             else
             {

@@ -538,12 +538,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         {
             // Guards against re-entry when setting control values raises change events that call
             // back into this method.
-            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoResult;
 
             SolarAreaProperties props = this.Data as SolarAreaProperties;
-            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NotUpdated;
 
-            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.OK;
 
             this.updatingDialogData = true;
             try
@@ -554,13 +554,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
                     // refreshed from the area in every direction.
                     props.ObjectName = this.edtSolarPlantName.Text;
 
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataUpdated;
                 }
                 else
                 {
                     this.edtSolarPlantName.Text = props.ObjectName;
 
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.ControlsUpdated;
                 }
 
                 this.EnableControls();
@@ -954,12 +954,12 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
 
         protected override Torvolio.CyGUI.Base.UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+            if (this.updatingDialogData) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoResult;
 
             SolarAreaProperties props = this.Data as SolarAreaProperties;
-            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+            if (ReferenceEquals(props, null)) return Torvolio.CyGUI.Base.UpdateDialogDataResult.NotUpdated;
 
-            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.NoOperation;
+            Torvolio.CyGUI.Base.UpdateDialogDataResult result = Torvolio.CyGUI.Base.UpdateDialogDataResult.OK;
 
             this.updatingDialogData = true;
             try
@@ -973,14 +973,14 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
                     this.partsList.FlatRoofProfileRmPrice = numLinePrice.Value;
                     this.partsList.StandPrice = numStandPrice.Value;
 
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DataUpdated;
                 }
                 else
                 {
                     numModulePrice.Value = partsList.ModulePrice;
                     numLinePrice.Value = partsList.FlatRoofProfileRmPrice;
                     numStandPrice.Value = partsList.StandPrice;
-                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
+                    result = Torvolio.CyGUI.Base.UpdateDialogDataResult.ControlsUpdated;
                 }
 
                 this.UpdateLabelQty();

@@ -79,10 +79,10 @@ namespace Torvolio.PlugIns.SolarPlants.Local
         /// </summary>
         public UpdateDialogDataResult UpdateDialogData(bool updateDialogData, SolarReimbursementData solarReimbursementData)
         {
-            if (_updating) return UpdateDialogDataResult.DataInvalid;
-            if (solarReimbursementData == null) return UpdateDialogDataResult.DataInvalid;
+            if (_updating) return UpdateDialogDataResult.Failed;
+            if (solarReimbursementData == null) return UpdateDialogDataResult.InvalidInput;
 
-            UpdateDialogDataResult result = UpdateDialogDataResult.DataInvalid;
+            UpdateDialogDataResult result = UpdateDialogDataResult.SetDataFailed;
 
             _updating = true;
             _reimbursementData = solarReimbursementData;
@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.SolarPlants.Local
                     solarReimbursementData.Boundaries[1] = numBoundary2.Value / 1000; // Scale unit from kW to MW;
                     solarReimbursementData.Boundaries[2] = numBoundary3.Value / 1000; // Scale unit from kW to MW;
 					solarReimbursementData.Boundaries[3] = numBoundary4.Value / 1000; // Scale unit from kW to MW;
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.GetDataSucceeded;
                 }
                 else
                 {

@@ -114,7 +114,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             BaseSolarPanelProperties solarpanelProps = this.Data as BaseSolarPanelProperties;
             if (solarpanelProps == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.StoppedNoData;
             }
 
             // The flag is set only after the null-data check, so a page without panel data never
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
                 solarpanelProps.Depth = this.edtDepth.Value;
                 solarpanelProps.ObjectFile = this.catalogFileSelector.File;
                 solarpanelProps.PeakPower = this.numPeakPower.Value;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.StoppedChanged;
             }
             else
             {

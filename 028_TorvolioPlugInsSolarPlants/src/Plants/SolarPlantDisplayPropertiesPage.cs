@@ -81,21 +81,21 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
             // Guards against re-entry while an update is running; the flag is reset in the finally
             // block even if an exception occurs.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoChange;
 
             if (!(Data is BaseSolarPlantProperties))
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.InvalidValue;
 
             // Stays Error only if an exception is caught; otherwise the result just reports the
             // direction, because the previews already hold the live property objects.
-            UpdateDialogDataResult result = UpdateDialogDataResult.DataInvalid;
+            UpdateDialogDataResult result = UpdateDialogDataResult.Error;
 
             updatingDialogData = true;
 
             try
             {
                 if (updateDialogData)
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.ApplyValueSuccess;
                 else
                     result = UpdateDialogDataResult.GetValueSuccess;
             }

@@ -127,13 +127,13 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 			// Re-entrant calls during an update are refused, so writing the name to the text box
 			// cannot start another update.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.InvalidParameter;
 
 			Torvolio.CaltaRa.Elements.RoofPanels.BaseSolarPlantProperties data = this.Data as Torvolio.CaltaRa.Elements.RoofPanels.BaseSolarPlantProperties;
 			if(data == null)
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.Error;
 
-			UpdateDialogDataResult result = UpdateDialogDataResult.DataValidated;
+			UpdateDialogDataResult result = UpdateDialogDataResult.DataValid;
 			updatingDialogData = true;
 			try
 			{
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 				{
 					txtName.Text = data.ObjectName;
 
-					result = UpdateDialogDataResult.DialogUpdated;
+					result = UpdateDialogDataResult.DataChanged;
 				}
 			}
 			catch(Exception e)

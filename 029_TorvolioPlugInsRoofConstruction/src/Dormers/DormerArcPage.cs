@@ -45,14 +45,14 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (updatingDialogData == true) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData == true) return UpdateDialogDataResult.Skipped;
             updatingDialogData = true;
             DormerBaseProperties dormerProperties = (Data as DormerBaseProperties);
             // The flag is cleared before every return, or every later call would be skipped.
             if (dormerProperties == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.CanceledDataError;
             }
             UpdateDialogDataResult result;
             if (updateDialogData == false)
@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                 dormerProperties.SecRight.RoofCreases[0].Height = numEavesLevel.Value;
                 dormerProperties.SecRight.RoofCreases[0].EavesHeight = numEavesLevel.Value;
                 dormerProperties.SecLeft.RoofCreases[0].EavesHeight = numEavesLevel.Value;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataUpdated;
             }
             updatingDialogData = false;
             return result;

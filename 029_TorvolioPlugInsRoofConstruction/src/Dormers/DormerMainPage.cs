@@ -44,13 +44,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (updatingDialogData == true) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData == true) return UpdateDialogDataResult.Skipped;
             updatingDialogData = true;
             DormerBaseProperties dormerProperties = (Data as DormerBaseProperties);
             if (dormerProperties == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.CanceledDataError;
             }
 
             // These are always made visible, so the Visible checks below always pass once this has
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                         dormerProperties.SideOverhang = this.numSideOverhang.Value;
                     }
                 }
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataUpdated;
             }
 
             // This runs after both directions. It clamps the top width to the full width, so a top

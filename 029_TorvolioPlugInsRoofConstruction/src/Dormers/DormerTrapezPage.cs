@@ -39,13 +39,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
         /// </summary>
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
-            if (updatingDialogData == true) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData == true) return UpdateDialogDataResult.Skipped;
             updatingDialogData = true;
             DormerBaseProperties dormerProperties = (Data as DormerBaseProperties);
             if (dormerProperties == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.CanceledDataError;
             }
             UpdateDialogDataResult result;
             if (updateDialogData == false)
@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                 dormerProperties.SecLeft.RoofCreases[0].Pitch = numGradient.Value;
                 dormerProperties.SecRight.RoofCreases[0].Pitch = numGradient.Value;
                 dormerProperties.CappedWing = this.chkCappedWing.Checked;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataUpdated;
             }
             updatingDialogData = false;
             return result;

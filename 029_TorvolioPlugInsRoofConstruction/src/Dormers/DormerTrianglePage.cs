@@ -44,7 +44,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 		/// </summary>
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData) {
 			if (this.updatingDialogData == true) {
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChangesDone;
 			}
 			this.updatingDialogData = true;
 			DormerBaseProperties pr = this.Data as DormerBaseProperties;
@@ -52,7 +52,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 				// Cleared before the early return, otherwise every later call would stop at the
 				// guard above.
 				this.updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.InputDataIsNull;
 			}
 			UpdateDialogDataResult result;
 			if (updateDialogData == false) {
@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers {
 			else {
 				pr.SecLeft.RoofCreases[0].Pitch = this.numGradientLeft.Value;
 				pr.SecRight.RoofCreases[0].Pitch = this.numGradientRight.Value;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataChanged;
 			}
 			this.updatingDialogData = false;
 			return result;

@@ -56,11 +56,11 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 		/// </summary>
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData) {
 			if (this.updatingDialogData == true) {
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChangesDone;
 			}
 			DormerBaseProperties pr = this.Data as DormerBaseProperties;
 			if (pr == null) {
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.InputDataIsNull;
 			}
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result = UpdateDialogDataResult.DataDisplayed;
@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OnRafters;
 							break;
 					}
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.DataChanged;
 				}
 			}
 			catch (Exception ex) {

@@ -68,13 +68,13 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			// Guards against re-entry when setting control values raises change events.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.ParamsEqual;
 			}
 			
 			var props = Data as BaseRoofWindowProperties;
 			if (props == null)
 			{
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
 			}
 
             var parent = props.Parent as BaseObject;
@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
                 props.RevealTopHorizontal = chkAlwaysHorizontal.Checked;
                 props.RevealBottomVertical = chkAlwaysVertical.Checked;
 				
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.ParamsAssigned;
 			}
 			else
 			{

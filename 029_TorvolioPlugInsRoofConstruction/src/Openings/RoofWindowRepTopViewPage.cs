@@ -64,12 +64,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			// Reentry guard: a call made while a transfer is running returns Cancel instead of
 			// nesting.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Cancel;
 
 			// Failed is returned before the guard flag is set, so the flag is never left true on
 			// this path.
 			if (!(Data is RoofWindowRepresentationProperties))
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Failed;
 
 			// No values are copied here in either direction; the method only reports Ok when
 			// writing back and DataToControlsTransferred when loading.
@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			UpdateDialogDataResult result;
 			if (updateDialogData)
 			{
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Ok;
 			}
 			else
 			{

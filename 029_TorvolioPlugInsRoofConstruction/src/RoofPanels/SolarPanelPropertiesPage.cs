@@ -371,11 +371,11 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			// Setting controls below raises change events that call back here; this flag stops
 			// that re-entry.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.CancelledOrNoData;
 			
 			BaseSolarPanelProperties properties = this.Data as BaseSolarPanelProperties;
 			if (properties == null)
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NoData;
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
 			int positionType = this.cboPositionType.SelectedIndex;
@@ -397,7 +397,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 				properties.PositionType			= (BaseSolarPanelProperties.RoofPanelPositionType)positionType;
 				properties.DepthOffset			= this.edtDepthOffset.Value;
 				properties.PeakPower			= this.numPeakPower.Value;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.OK;
 			}
 			else
 			{
@@ -408,7 +408,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 				this.cboPositionType.SelectedIndex = (int)properties.PositionType;
 				this.edtDepthOffset.Value		= properties.DepthOffset;
 				this.numPeakPower.Value			= properties.PeakPower;
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.Synchronized;
 			}
 
 			// Peak power only applies to PV panels, so it is greyed out for other panel types.

@@ -124,22 +124,22 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         {
             // Guards against re-entry while the page is being synchronised.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.CancelledOrNoData;
 
 			RoofPanelRepresentationProperties manProperties = this.Data as RoofPanelRepresentationProperties;
             if (manProperties == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.NoData;
             updatingDialogData = true;
             UpdateDialogDataResult result;
             // Both directions only report a result; the values are shared through the previews, so
             // there is nothing to copy.
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.OK;
             }
             else
             {
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Synchronized;
             }
 
             updatingDialogData = false;

@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 		{
 			// Guards against re-entry, because setting editor values raises change events that
 			// lead back into this method.
-			if(this.updatingDialogData) return(UpdateDialogDataResult.NoOperation);
+			if(this.updatingDialogData) return(UpdateDialogDataResult.Unchanged);
 			this.updatingDialogData = true;
 			UpdateDialogDataResult ret;
 			// A true argument copies the editors into the properties; a false argument loads the
@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
                 this.m_ArrowProperties.Width = this.numArrowWidth.Value;
                 this.m_ArrowProperties.WidthArrowHead = this.numWidthArrowHead.Value;
                 this.m_ArrowProperties.HeightArrowHead = this.numHeightArrowHead.Value;
-                ret = UpdateDialogDataResult.DataValidated;
+                ret = UpdateDialogDataResult.UpdatedDataOK;
 			}
 			else
 			{

@@ -167,18 +167,18 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     }
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
-      if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+      if (updatingDialogData) return UpdateDialogDataResult.NoChanges;
       
       updatingDialogData = true;
       
       if (!(Data is ExcavationProperties))
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.IllegalData;
       }
       else
       {
-        UpdateDialogDataResult retVal = (updateDialogData ? UpdateDialogDataResult.DataValidated :
+        UpdateDialogDataResult retVal = (updateDialogData ? UpdateDialogDataResult.Updated :
                                                             UpdateDialogDataResult.Uptodate);
         updatingDialogData = false;
         return retVal;

@@ -166,7 +166,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
     {
       // Prevent from event processing.
       if (updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.UpdateDialogDataCanceled;
       // Set flag for updating dialog data.
       updatingDialogData = true;
 
@@ -176,7 +176,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       if (!(Data is ExcavationProperties))
       {
         updatingDialogData = false;
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.UpdateDialogDataNotAvailable;
       }
 
       // 1.: User selected values from page.
@@ -184,7 +184,7 @@ namespace Torvolio.PlugIns.Terrain.Excavation
       //     Retrieve all data from the page and store the values to the property structure.
       if (updateDialogData)
       {
-        result = UpdateDialogDataResult.DataValidated;
+        result = UpdateDialogDataResult.UpdateDialogDataOK;
       }
       else
       {

@@ -88,9 +88,9 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
       // Prevent from event processing.
-      if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+      if (updatingDialogData) return UpdateDialogDataResult.UpdateDialogDataCanceled;
       // Check if dialog is available.
-      if (northArrowProperties == null) return UpdateDialogDataResult.DataTypeInvalid;
+      if (northArrowProperties == null) return UpdateDialogDataResult.UpdateDialogDataNotAvailable;
       // Set flag for updating dialog data.
       updatingDialogData = true;
       UpdateDialogDataResult result;
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.Terrain.NorthArrow
           // Z scale not yet used.
 
           // Indicate that the dialog controls were updated with respect to the data.
-          result = UpdateDialogDataResult.DataValidated;
+          result = UpdateDialogDataResult.UpdateDialogDataOK;
         }
         else
         {

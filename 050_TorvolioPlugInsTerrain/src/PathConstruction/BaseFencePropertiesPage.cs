@@ -392,12 +392,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
       if (this.updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.None;
       this.updatingDialogData = true;
       if (null == this.renderPostProperties)
       {
         this.updatingDialogData = false;
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.NoData;
       }
 
       UpdateDialogDataResult result;
@@ -647,7 +647,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         this.tfsTextureTransformSegment.Enabled = true;
 
-        result = UpdateDialogDataResult.DataValidated;
+        result = UpdateDialogDataResult.Saved;
       }
 
       // Enable / Disable stuff

@@ -154,13 +154,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         {
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Unchanged;
             }
             this.updatingDialogData = true;
             if (this.iOuterWallProps == null)
             {
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Invalid;
             }
             UpdateDialogDataResult unchanged;
             if (!updateDialogData)
@@ -188,7 +188,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 this.topHeightEditor.Value = this.iOuterWallProps.TopPlateHeight;
                 this.topBorderEditor.Value = this.iOuterWallProps.TopPlateOverhang;
                 this.topThicknessEditor.Value = this.iOuterWallProps.TopPlateThickness;
-                unchanged = UpdateDialogDataResult.DialogUpdated;
+                unchanged = UpdateDialogDataResult.DataChanged;
             }
             else
             {
@@ -208,7 +208,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 this.iOuterWallProps.TopPlateOverhang = this.topBorderEditor.Value;
                 this.iOuterWallProps.TopSurfacePlanar = !this.topPlanarCheckBox.Checked;
                 this.iOuterWallProps.TopPlateThickness = this.topThicknessEditor.Value;
-                unchanged = UpdateDialogDataResult.DataValidated;
+                unchanged = UpdateDialogDataResult.PropertiesChanged;
             }
             // Runs after both directions so the sketch and the enabled state always match the
             // current data and check boxes.

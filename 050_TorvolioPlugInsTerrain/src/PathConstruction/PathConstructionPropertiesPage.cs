@@ -362,14 +362,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 			// Writing control values fires their change handlers; this flag makes Rotate, file and
 			// type handlers ignore those calls.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 
 			updatingDialogData = true;
 
 			if (properties == null)
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 			}
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
@@ -385,7 +385,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				// as the starting value.
 				numSegemtLength.Value = (Util.Abs(properties.SegmentLength) >= 0.00001) ? properties.SegmentLength : 0.5;
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DataToControls;
 			}
 			else
 			{
@@ -394,7 +394,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 				// An unchecked box stores 0.0, which the read side treats as no segment length.
 				properties.SegmentLength = chkSegmentLength.Checked ? numSegemtLength.Value : 0.0;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.ControlsToData;
 			}
 
 			sketchProfile.Profile = properties.Face;

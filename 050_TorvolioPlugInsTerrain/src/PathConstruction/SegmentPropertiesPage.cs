@@ -95,14 +95,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             updatingDialogData = true;
             // Data is read again on every update, not only in OnInitDialogPage.
             properties = Data as PathConstructionProperties;
             if (properties == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
             }
             UpdateDialogDataResult result;
             if (updateDialogData)
@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 // Only the name and length are written back; pitch and heading are display only.
                 properties.CurrentSegment.Description = ucName.Text;
                 UpdateLocationPoints();
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataToControls;
             }
             else
             {
@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 numLength.Value = properties.CurrentSegment.SegmentLine.Length;
                 numPitch.Value = properties.CurrentSegment.VertAngle;
                 numHeading.Value = properties.CurrentSegment.HoriAngle;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.ControlsToData;
             }
             updatingDialogData = false;
             return result;

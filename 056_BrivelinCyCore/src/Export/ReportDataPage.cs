@@ -112,7 +112,7 @@ namespace Torvolio.CyCore.Export
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
 
             updatingDialogData = true;
 
@@ -121,14 +121,14 @@ namespace Torvolio.CyCore.Export
                 // The guard must be cleared before the early return, or every later call would
                 // return None.
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error;
             }
 
             UpdateDialogDataResult retVal;
 
             if (updateDialogData)
             {
-                retVal = UpdateDialogDataResult.DataValidated;
+                retVal = UpdateDialogDataResult.DialogToDataSuccessful;
             }
             else
             {

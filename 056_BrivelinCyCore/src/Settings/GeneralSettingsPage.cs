@@ -43,11 +43,11 @@ namespace Torvolio.CyCore.Settings
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if ( updatingDialogData )
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.nothing;
 
 			GeneralSettings settings = Data as GeneralSettings;
 			if ( settings == null )
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.unknownData;
 
 			updatingDialogData = true;
 			
@@ -75,7 +75,7 @@ namespace Torvolio.CyCore.Settings
 				// before any settings are loaded.
 				settings.NetWorkCheckInterval		= numericUpDownSecondsInterval.Value;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.setDone;
 			}
 
 			// The enabled state follows the stored UseNetwork after either direction, so the

@@ -103,12 +103,12 @@ namespace Torvolio.CyCore.Settings
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.nothing;
 
 			ToolSettings toolSettings = this.Data as ToolSettings;
 
 			if (toolSettings == null)
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.unknownData;
 
 			this.updatingDialogData = true;
 			
@@ -119,7 +119,7 @@ namespace Torvolio.CyCore.Settings
 			}
 			else
 			{
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.setDone;
 			}
 
 			this.updatingDialogData = false;

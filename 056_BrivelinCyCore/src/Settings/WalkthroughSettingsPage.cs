@@ -64,7 +64,7 @@ namespace Torvolio.CyCore.Settings
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if ( updatingDialogData )
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.nothing;
 
 			updatingDialogData = true;
 
@@ -72,7 +72,7 @@ namespace Torvolio.CyCore.Settings
 			if ( settings == null )
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.unknownData;
 			}
 
 			UpdateDialogDataResult result;
@@ -105,7 +105,7 @@ namespace Torvolio.CyCore.Settings
 				settings.RotationSpeed					= numericEditorRotationSpeed.Value;
 				settings.ShiftSpeedupFactor				= numericEditorShiftSpeedupFactor.Value;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.setDone;
 			}
 
 			updatingDialogData = false;

@@ -183,15 +183,15 @@ namespace Torvolio.CyCore.Views
         {
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
             if (Data as ChooseViewsData == null)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoChange;
             }
 
             updatingDialogData = true;
-            UpdateDialogDataResult result = updateDialogData ? UpdateDialogDataResult.DataValidated : UpdateDialogDataResult.NoOperation;
+            UpdateDialogDataResult result = updateDialogData ? UpdateDialogDataResult.DataChanged : UpdateDialogDataResult.None;
             updatingDialogData = false;
 
             return result;

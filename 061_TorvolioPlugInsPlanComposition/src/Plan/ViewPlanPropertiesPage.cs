@@ -72,11 +72,11 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
             // While a pass is running, further calls return WaitingForCompletion instead of
             // overwriting the values.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.WaitingForCompletion;
 
             ViewPlanProperties vp = Data as ViewPlanProperties;
             if (vp == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
 
             updatingDialogData = true;
 
@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                     vp.Scale = numScale.Value;
                 else
                     vp.Scale = scaleValues[index];
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.ValueChanged;
             }
             else
             {

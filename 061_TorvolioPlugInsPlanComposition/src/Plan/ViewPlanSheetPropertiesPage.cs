@@ -133,11 +133,11 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
             // Guards against re-entry while controls are being set, e.g. through
             // cboISOFormats_SelectedIndexChanged.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.WaitingForCompletion;
 
             ViewPlanSheetProperties props = Data as ViewPlanSheetProperties;
             if (props == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
 
             updatingDialogData = true;
 
@@ -200,7 +200,7 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
                 // ISO or Printer sources.
                 numWidth.Value = sheetSize.Width;
                 numHeight.Value = sheetSize.Height;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.ValueChanged;
             }
             else
             {

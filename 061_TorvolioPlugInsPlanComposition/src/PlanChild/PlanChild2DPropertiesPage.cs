@@ -67,12 +67,12 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 			if (updatingDialogData) {
 				// While the flag is set, any nested call, such as one from a control event raised
 				// while controls are being set, returns at once.
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Undefined;
 			}
 
 			PlanChild2DProperties castedDlgData = Data as PlanChild2DProperties;
 			if (castedDlgData == null) {
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.DialogDataUnassigned;
 			}
 
 			// The section group is shown only for section views.
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 					castedDlgData.EnhancedHiddenLine = chkEnhancedHiddenLine.Checked;
 				}
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.ControlsUpdated;
 			} // if update requested
 			else {
 				// Setting controls ...
@@ -138,7 +138,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild {
 					chkSectionHiddenLine.Checked = castedDlgData.SectionHiddenLine;
 					chkEnhancedHiddenLine.Checked = castedDlgData.EnhancedHiddenLine;
 				}
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataStructureUpdated;
 			} // if setting controls
 
 			// this code is executed either way

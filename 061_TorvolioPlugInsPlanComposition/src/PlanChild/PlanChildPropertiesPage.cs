@@ -13,14 +13,14 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
             // Loading the controls fires their change events, which can call back here; the flag
             // stops that re-entry.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Ok;
 
             PlanChildProperties planchildDialogData = Data as PlanChildProperties;
 
             // Data of any other type cannot be mapped to these controls, so the call fails without
             // touching the data.
             if (planchildDialogData == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
 
             updatingDialogData = true;
 
@@ -33,7 +33,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                 planchildDialogData.ShowFrame = chkShowFrame.Checked;
                 planchildDialogData.PlanChildName = edtName.Text;
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.WrittenToData;
             }
             else
             {

@@ -84,9 +84,9 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		/// Updates the dialog-data or the data-base with the dialog-data.
 		/// </summary>
 		/// <returns>
-		/// <para><see cref="UpdateDialogDataResult.NoOperation" /> - if nothing changed</para>
+		/// <para><see cref="UpdateDialogDataResult.NoChanges" /> - if nothing changed</para>
 		/// <para><see cref="UpdateDialogDataResult.DataBaseChanged" /> - if the data base and the dialog-data are unchanged and have changed</para>
-		/// <para><see cref="UpdateDialogDataResult.DataValidated" /> - if the visual parameters has changed (such as the position-vector or the orientations, but not the parameter which will affect the model entity edges)</para>
+		/// <para><see cref="UpdateDialogDataResult.VisualParamChanged" /> - if the visual parameters has changed (such as the position-vector or the orientations, but not the parameter which will affect the model entity edges)</para>
 		/// <para><see cref="UpdateDialogDataResult.ParameterChanged" /> - if the parameter which will affect the model entity edges were changed</para>
 		/// <para><see cref="UpdateDialogDataResult.MaterialChanged" /> - if a matiral has changed</para>
 		/// </returns>
@@ -95,11 +95,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			// at first it has to be checked, that the dialog data is not uptodate!
 			//---------------------------------------------------------------------
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChanges;
 
 			CsgNodeOperation csgNodeO = treeNode as CsgNodeOperation;
 			if ((solidProps == null) || (csgNodeO == null))
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.InvalidData;
 
 			// The flag blocks re-entrant updates raised by control change events while values are
 			// copied in either direction.
@@ -139,7 +139,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 				// reference, so the node never shares the selector's matrix.
 				csgNodeO.Transformation.CopyValuesFrom(transformSelector.TransformationMatrix);
 			
-				return UpdateDialogDataResult.DataValidated;
+				return UpdateDialogDataResult.VisualParamChanged;
 			}
 			finally
 			{

@@ -87,9 +87,9 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		/// Updates the dialog-data or the data-base with the dialog-data.
 		/// </summary>
 		/// <returns>
-		/// <para><see cref="UpdateDialogDataResult.NoOperation" /> - if nothing changed</para>
+		/// <para><see cref="UpdateDialogDataResult.NoChanges" /> - if nothing changed</para>
 		/// <para><see cref="UpdateDialogDataResult.DataBaseChanged" /> - if the data base and the dialog-data are unchanged and have changed</para>
-		/// <para><see cref="UpdateDialogDataResult.DataValidated" /> - if the visual parameters has changed (such as the position-vector or the orientations, but not the parameter which will affect the model entity edges)</para>
+		/// <para><see cref="UpdateDialogDataResult.VisualParamChanged" /> - if the visual parameters has changed (such as the position-vector or the orientations, but not the parameter which will affect the model entity edges)</para>
 		/// <para><see cref="UpdateDialogDataResult.ParameterChanged" /> - if the parameter which will affect the model entity edges were changed</para>
 		/// <para><see cref="UpdateDialogDataResult.MaterialChanged" /> - if a matiral has changed</para>
 		/// </returns>
@@ -98,11 +98,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			// at first it has to be checked, that the dialog data is not uptodate!
 			//---------------------------------------------------------------------
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChanges;
 
 			CsgNodeExtrusion csgNodeE = treeNode as CsgNodeExtrusion;
 			if ((solidProps == null) || (csgNodeE == null))
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.InvalidData;
 
 			updatingDialogData = true;
 			try
@@ -137,7 +137,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			
 				// Materials and height change here too, but the result is still reported as a
 				// visual parameter change.
-				return UpdateDialogDataResult.DataValidated;
+				return UpdateDialogDataResult.VisualParamChanged;
 			}
 			finally
 			{

@@ -79,7 +79,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             if (this.updatingDialogData)  return 0;
                  
             Torvolio.CySolid.Csg.CsgNodeRotation node = this.treeNode as Torvolio.CySolid.Csg.CsgNodeRotation;
-            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid;
+            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.ErrorCancel;
             
             this.updatingDialogData = true;
             try
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     this.numSegments.Value = node.Segments;
                     this.numAngle.Value    = node.Angle;
                     
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.Ok;
                 }
                 else
                 {
@@ -113,7 +113,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     node.Segments = (int)this.numSegments.Value;
                     node.Angle    = this.numAngle.Value;
 
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.NeedUpdateView;
                 }
             }
             finally  { this.updatingDialogData = false; }

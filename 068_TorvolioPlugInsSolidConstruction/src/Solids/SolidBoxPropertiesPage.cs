@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // half-set values back into the node.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Failure;
             }
 
             CsgNodeBox boxNode = treeNode as CsgNodeBox;
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // TreeNode is set; in either case nothing is copied.
             if (solidProps == null || boxNode == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.NoAction;
             }
 
             updatingDialogData = true;
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                 boxNode.Depth = numDepth.Value;
                 boxNode.Height = numHeight.Value;
 
-                return UpdateDialogDataResult.DataValidated;
+                return UpdateDialogDataResult.StoreDataFromUI;
             }
             finally
             {

@@ -79,11 +79,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.DataNotUpdated;
 
 			CsgNodeCone node = this.treeNode as CsgNodeCone;
 			if ((this.solidProps == null) || (node == null))
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NoSuitableData;
 
 			this.updatingDialogData = true;
 			try
@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					this.numHeight.Value = node.Height;
 					this.numSegments.Value = node.Segments;
 
-					return UpdateDialogDataResult.DialogUpdated;
+					return UpdateDialogDataResult.DialogDataUpdated;
 				}
 				else
 				{
@@ -123,7 +123,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					node.Height = this.numHeight.Value;
 					node.Segments = (int)this.numSegments.Value;
 
-					return UpdateDialogDataResult.DataValidated;
+					return UpdateDialogDataResult.DataUpdated;
 				}
 			}
 			finally

@@ -151,14 +151,14 @@ public class SolidConstructionPropertiesPage : CyUserDialogPage
 		// Guards against re-entry when setting chkShowMaterial.Checked raises CheckedChanged,
 		// which leads back into an update.
 		if (updatingDialogData)
-			return UpdateDialogDataResult.NoOperation;
+			return UpdateDialogDataResult.InvalidArgument;
 
 		// This local shadows the field and reads Data again, so this method still works before
 		// OnInitDialogPage has set the field.
 		SolidConstructionProperties sp = Data as SolidConstructionProperties;
 
 		if (sp == null)
-			return UpdateDialogDataResult.DataTypeInvalid;
+			return UpdateDialogDataResult.InvalidParameter;
 
 		updatingDialogData = true;
 
@@ -170,7 +170,7 @@ public class SolidConstructionPropertiesPage : CyUserDialogPage
 			
 				// Writing to the data returns UpdateStructures, which asks the caller to rebuild
 				// structures; reading into the controls returns ok.
-				return UpdateDialogDataResult.DataValidated;
+				return UpdateDialogDataResult.UpdateStructures;
 			}
 			else
 			{

@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // half-set values back into the node.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Failure;
             }
 
             CsgNodeCylinder cylNode = treeNode as CsgNodeCylinder;
@@ -109,7 +109,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             // TreeNode is set; in either case nothing is copied.
             if (solidProps == null || cylNode == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.NoAction;
             }
 
             updatingDialogData = true;
@@ -146,7 +146,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                 // the editor cannot show.
                 cylNode.Segments = (int)numSegments.Value;
 
-                return UpdateDialogDataResult.DataValidated;
+                return UpdateDialogDataResult.StoreDataFromUI;
             }
             finally
             {

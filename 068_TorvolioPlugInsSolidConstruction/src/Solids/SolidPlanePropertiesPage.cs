@@ -136,13 +136,13 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		{
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Nothing;
 			}
 			CsgNodePlane csgNodePlane = treeNode as CsgNodePlane;
 			// Returns Canceled before init or when no plane node is set.
 			if (solidProps == null || csgNodePlane == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Canceled;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -170,7 +170,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					csgNodePlane.Width = numWidth.Value;
 					csgNodePlane.Depth = numDepth.Value;
 					csgNodePlane.Height = numHeight.Value;
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.Data;
 				}
 				// Shows the normal to three decimals, e.g. 0/0/-1 becomes "x/y/z 0.000 / 0.000 /
 				// -1.000".

@@ -92,11 +92,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			// Control events raised by the writes below can call back into this method. The flag
 			// makes any such nested call return Unchanged, so it does no work.
 			if (updatingDialogData) {
-				return UpdateDialogDataResult.NoOperation;			// Prevent deep recursions.
+				return UpdateDialogDataResult.Unchanged;			// Prevent deep recursions.
 			}
 			CsgNodePyramid node = treeNode as CsgNodePyramid;
 			if (solidProps == null || node == null) {
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Inaccessible;
 			}
 			// This flag is reset in the finally block, so an exception thrown by a setter cannot
 			// leave the page stuck ignoring updates.
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					node.Width = numWidth.Value;
 					node.Depth = numDepth.Value;
 					node.Height = numHeight.Value;
-					return UpdateDialogDataResult.DataValidated;
+					return UpdateDialogDataResult.ChangedModel;
 				}
 				else {							// Update dialog from node.
 					txtName.Text = node.Name;

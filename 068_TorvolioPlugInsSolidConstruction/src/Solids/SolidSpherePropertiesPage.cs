@@ -73,11 +73,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.DataNotUpdated;
 
 			CsgNodeSphere node = this.treeNode as CsgNodeSphere;
 			if ((this.solidProps == null) || (node == null))
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NoSuitableData;
 
 			this.updatingDialogData = true;
 			try
@@ -95,7 +95,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					this.numVerticalSegments.Value = node.VerticalSegments;
 					this.numHorizontalSegments.Value = node.HorizontalSegments;
 
-					return UpdateDialogDataResult.DialogUpdated;
+					return UpdateDialogDataResult.DialogDataUpdated;
 				}
 				else
 				{
@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					node.VerticalSegments = (int)this.numVerticalSegments.Value;
 					node.HorizontalSegments = (int)this.numHorizontalSegments.Value;
 
-					return UpdateDialogDataResult.DataValidated;
+					return UpdateDialogDataResult.DataUpdated;
 				}
 			}
 			finally

@@ -131,12 +131,12 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 			// that come back here.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Nothing;
 			}
 			SolidSubtractionProperties solidSubtractionProperties = base.Data as SolidSubtractionProperties;
 			if (solidSubtractionProperties == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Canceled;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -152,7 +152,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 					solidSubtractionProperties.ObjectSubtraction = chkObjects.Checked;
 					solidSubtractionProperties.ObjectFoils = objectScopeSelector.Selection;
 					objectTypeSelector.GetExcludedTypes(solidSubtractionProperties.ExcludedObjectTypes);
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.Data;
 				}
 				else
 				{

@@ -88,11 +88,11 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 			// Control events raised by the writes below can re-enter this method. The flag makes
 			// any such call return Unchanged.
 			if (updatingDialogData) {
-				return UpdateDialogDataResult.NoOperation;			// Prevent deep recursions.
+				return UpdateDialogDataResult.Unchanged;			// Prevent deep recursions.
 			}
 			CsgNodeTorus node = treeNode as CsgNodeTorus;
 			if (solidProps == null || node == null) {
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Inaccessible;
 			}
 			updatingDialogData = true;
 			try {
@@ -112,7 +112,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids {
 					node.TorusSegments = (int)numTorusSegments.Value;
 					// numSegments feeds TubeSegments, while numTorusSegments feeds TorusSegments.
 					node.TubeSegments = (int)numSegments.Value;
-					return UpdateDialogDataResult.DataValidated;
+					return UpdateDialogDataResult.ChangedModel;
 				}
 				else {							// Update dialog from node.
 					txtName.Text = node.Name;

@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
             if (this.updatingDialogData)  return 0;
                  
             Torvolio.CySolid.Csg.CsgNodeWedge node = this.treeNode as Torvolio.CySolid.Csg.CsgNodeWedge;
-            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataTypeInvalid;
+            if (this.solidProps == null || node == null)  return Torvolio.CyGUI.Base.UpdateDialogDataResult.ErrorCancel;
             
             this.updatingDialogData = true;
             try
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     this.numDepth.Value  = node.Depth;
                     this.numHeight.Value = node.Height;
                     
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DialogUpdated;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.Ok;
                 }
                 else
                 {
@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
                     node.Depth  = this.numDepth.Value;
                     node.Height = this.numHeight.Value;
 
-                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.DataValidated;
+                    return Torvolio.CyGUI.Base.UpdateDialogDataResult.NeedUpdateView;
                 }
             }
             finally  { this.updatingDialogData = false; }

@@ -106,7 +106,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
       // change.
       if (this.updatingDialogData)
       {
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.Unchanged;
       }
 
       // Without a sweep node or solid properties, nothing is read or written and NoData is
@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
 
       if (this.solidProps == null || treeNode == null)
       {
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.NoData;
       }
 
       // Setting control values below raises their change events, and OnWidthChanged or
@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Solids
           treeNode.Profile.origin.x = this.numOriginX.Value;
           treeNode.Profile.origin.y = this.numOriginY.Value;
 
-          result = UpdateDialogDataResult.DataValidated;
+          result = UpdateDialogDataResult.DataUpdated;
         }
 
         // The sketch is given the node's own profile object in both directions, so later in-place

@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             // Guards against re-entry while values are pushed into the controls. A nested call
             // reports success without touching the data.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Success;
 
             updatingDialogData = true;
 
@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
             if (data == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.DataIsNotValid;
             }
 
             UpdateDialogDataResult updResult;
@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.ItemList2D.Export
                 // The checked index is cast as is, so the items must keep the enum order.
                 data.SearchOptions = (ItemList2DSearchOptions)rbAlleKomponent.CheckedIndex;
 
-                updResult = UpdateDialogDataResult.DataValidated;
+                updResult = UpdateDialogDataResult.UpdateSuccess;
             }
             else
             {

@@ -144,19 +144,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
             // raise change events that call back here.
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
 
             FacadeWallGridProperties data = this.Data as FacadeWallGridProperties;
 
             if (data == null)
             {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Unsuccessful;
             }
 
             // Stays at FailNoFurtherUpdate if an exception is logged before either branch sets a
             // result.
-            UpdateDialogDataResult result = UpdateDialogDataResult.DataInvalid;
+            UpdateDialogDataResult result = UpdateDialogDataResult.FailNoFurtherUpdate;
 
             this.updatingDialogData = true;
 
@@ -170,7 +170,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
 
                     data.CellColor = this.colColor.Color;
 
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.Success;
                 }
                 else
                 {
@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.FacadeGrid
 
                     // Data-to-dialog reports SuccessNoFurtherUpdate, dialog-to-data reports
                     // Success.
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.SuccessNoFurtherUpdate;
                 }
             }
             catch (Exception ex)

@@ -140,9 +140,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 		{
 			// Setting the radio buttons below raises CheckedChanged. This flag stops that from
 			// re-entering the data exchange.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (updatingDialogData) return UpdateDialogDataResult.NoUpdate;
 			_wallLayoutData = Data as WallLayoutData;
-			if (_wallLayoutData == null) return UpdateDialogDataResult.DataInvalid;
+			if (_wallLayoutData == null) return UpdateDialogDataResult.Fail;
 
 			updatingDialogData = true;
 
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 					_optCurrentStory.Checked ? ItemListSearchOptions.CurrentStory :
 					_optCurrentFoil.Checked ? ItemListSearchOptions.CurrentFoil : ItemListSearchOptions.SelectedElements;
 				OnWallTypeChanged();
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataValid;
 			}
 			else
 			{

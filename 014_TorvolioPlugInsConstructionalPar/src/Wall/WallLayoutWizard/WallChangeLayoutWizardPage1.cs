@@ -166,12 +166,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			// Guards against re-entry caused by setting Checked on the scope options below.
 			if(this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.DataUpdateIgnored;
 			}
 
 			if(this.assignedData == null)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.ComputationFailed;
 			}
 
 			this.updatingDialogData = true;
@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 
 				this.UpdateDataGrid();
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.ValueSet;
 			}
 			else
 			{
@@ -196,7 +196,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 				this.optCurrentFoil.Checked = this.assignedData.SearchOptions == ItemListSearchOptions.CurrentFoil;
 				this.optSelectedWalls.Checked = this.assignedData.SearchOptions == ItemListSearchOptions.SelectedElements;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataSyncNecessary;
 			}
 
 			this.updatingDialogData = false;

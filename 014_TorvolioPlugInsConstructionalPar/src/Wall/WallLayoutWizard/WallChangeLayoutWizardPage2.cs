@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			// back into this method.
 			if(this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.DataUpdateIgnored;
 			}
 
 			WallChangeLayoutWizardPage1 parentPage = (WallChangeLayoutWizardPage1)this.ParentWizard.WizardPages[0];
@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			// No wall type was picked on page one, so nothing can be read or written.
 			if(this.target == null)
 			{
-				return UpdateDialogDataResult.DataInvalid;
+				return UpdateDialogDataResult.ValueNotSet;
 			}
 
 			this.updatingDialogData = true;
@@ -157,7 +157,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 				// Falls through to Outer when none of the other three options is checked.
 				this.target.AdjustmentType = this.optAxis.Checked ? CenterlineAdjustmentType.Axis : this.optInner.Checked ? CenterlineAdjustmentType.Inside : this.optLayer.Checked ? CenterlineAdjustmentType.Layer : CenterlineAdjustmentType.Outside;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.ValueSet;
 			}
 			else
 			{
@@ -166,7 +166,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 				this.optLayer.Checked = target.AdjustmentType == CenterlineAdjustmentType.Layer;
 				this.optOuter.Checked = target.AdjustmentType == CenterlineAdjustmentType.Outside;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataSyncNecessary;
 			}
 
 			// The flag is only reset on this path; an exception above would leave it set and block

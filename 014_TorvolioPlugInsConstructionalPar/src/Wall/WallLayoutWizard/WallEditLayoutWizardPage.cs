@@ -93,14 +93,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         {
 		    ////is in from update dialog Data
 		    if(updatingDialogData)
-			    return UpdateDialogDataResult.NoOperation;
+			    return UpdateDialogDataResult.NoChanges;
 
             ////queried data
             WallLayoutData = Data as WallLayoutData;
             // NoData is returned before the reentrancy flag is set, so the flag never stays true
             // on this path.
             if (WallLayoutData == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.NoData;
 
             // Checking radio buttons below raises CheckedChanged, which leads back here. The flag
             // makes those nested calls return NoChanges.
@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 WallLayoutData.SearchOptions = (ItemListSearchOptions)(rboBuildings.Checked ? 0 : rboCurrentBuilding.Checked ? 1 : rboCurrentStory.Checked ? 2 : rboCurrentFoil.Checked ? 3 : 4);
 
 			    ComputeWallTypesInGrid();
-			    res = UpdateDialogDataResult.DataValidated;
+			    res = UpdateDialogDataResult.Data;
 		    }
 
 		    else

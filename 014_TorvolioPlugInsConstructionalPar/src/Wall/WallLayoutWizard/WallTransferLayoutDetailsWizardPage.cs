@@ -126,12 +126,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         {
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
 
             if (_layout == null)
             {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Cancel;
             }
 
             updatingDialogData = true;
@@ -151,7 +151,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                                 : CenterlineAdjustmentType.Inside;
                     }
 
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.SuccessAndStop;
                 }
                 else
                 {
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                         optOuter.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Inside;
                     }
 
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.Success;
                 }
             }
             finally

@@ -112,12 +112,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.DataValidated;
+                return UpdateDialogDataResult.Success;
 
             wallLayoutData = Data as TransferWallLayoutData;
 
             if (wallLayoutData == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
 
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                         optCurrentFoil.Checked ? ItemListSearchOptions.CurrentFoil :
                         ItemListSearchOptions.SelectedElements;
                 fillDgv();
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.TransferredDataFromControls;
             }
             else
             {

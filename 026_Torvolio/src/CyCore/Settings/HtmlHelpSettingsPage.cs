@@ -138,14 +138,14 @@ namespace Torvolio.CyCore.Settings {
             // untouched.
             if (this.updatingDialogData)
             {              
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
 
             // Data that is not ToolSettings gives Skipped before the flag is set, so the flag is
             // never left set on that path.
             if ((this.Data as ToolSettings) == null)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Skipped;
             }
 
             // The flag guards against re-entry until the result is decided; it must be cleared
@@ -159,7 +159,7 @@ namespace Torvolio.CyCore.Settings {
             }
             else
             {
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Transferred;
             }
             
             this.updatingDialogData = false;

@@ -127,13 +127,13 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
             // Guards against re-entry, since setting control values raises change events that call
             // back here.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Idle;
 
             var properties = this.Data as SolarModulRowProperties;
             if (properties == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.NoProperties;
 
-            var result = UpdateDialogDataResult.DataInvalid;
+            var result = UpdateDialogDataResult.Failed;
 
             this.updatingDialogData = true;
 
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Flex
                     properties.DistanceToNext = this.numRowDistance.Value;
                     properties.UseCommonRowDistance = this.chkDistanceForAll.Checked;
                     this.setShadowDistAutoState();
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.DialogPageChanged;
                 }
                 else
                 {

@@ -287,11 +287,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
             // into this method; without the guard those calls would overwrite data with
             // half-updated control values.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Error_AlreadyUpdating;
 
             GenericFlatOpposedProperties data = Data as GenericFlatOpposedProperties;
             if (data == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Error_GetDialogDataFailed;
 
             // Every path after this point must reach the reset below, because the handlers return
             // early while the flag is set. An exception thrown here leaves the flag set and
@@ -344,7 +344,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatOpposed
                         data.EndClampId = comboitem.Identifier;
                 }
                 #endregion
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.OK_DataChanged;
             }
             else
             {

@@ -307,11 +307,11 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 		protected override UpdateDialogDataResult UpdateDialogData( bool updateDialogData )
 		{
 			if( updatingDialogData )
-				return UpdateDialogDataResult.NoOperation; 
+				return UpdateDialogDataResult.unchanged; 
 
 			GenericFlatProperties prop = this.Data as GenericFlatProperties;
 			if( prop == null )
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.incompatibleObject;
 
 			// The flag is set only after both early returns, so an incompatible object never
 			// leaves it set. It is cleared again at the end without a try/finally, so an exception
@@ -368,7 +368,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 						prop.EndClampId = clmp.Identifier;
 				}
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.updated;
 			}
 			else
 			{

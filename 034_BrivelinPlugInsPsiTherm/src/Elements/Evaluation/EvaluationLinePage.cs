@@ -109,16 +109,16 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			{
 				if (updatingDialogData)
 				{
-					return UpdateDialogDataResult.NoOperation;
+					return UpdateDialogDataResult.None;
 				}
 
 				EvaluationLineProperties evaluationLineProperties = Data as EvaluationLineProperties;
 				if (null == evaluationLineProperties)
 				{
-					return UpdateDialogDataResult.NoOperation;
+					return UpdateDialogDataResult.NothingChanged;
 				}
 
-				UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
+				UpdateDialogDataResult result = UpdateDialogDataResult.None;
 
 				updatingDialogData = true;
 				if (!updateDialogData)
@@ -208,7 +208,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 					evaluationLineProperties.TextHeight3 = numericEditor5.Value;
 
 
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.DataChanged;
 				}
 
 
@@ -219,7 +219,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 			catch (Exception ex)
 			{
 				Logging.Log(this, ex.StackTrace, LoggingType.System);
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			}
 		}
 

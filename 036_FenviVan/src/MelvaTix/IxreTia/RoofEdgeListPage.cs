@@ -83,18 +83,18 @@ namespace FenviVan.MelvaTix.IxreTia
             // if the dialog data is updated from the gui return
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             }
             // check dialog type
             if (!(this.Data is IxreTia.WoodenPartListData))
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
             }
 
             UpdateDialogDataResult result;
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DialogData;
             }
             else
             {

@@ -91,8 +91,8 @@ namespace FenviVan.MelvaTix.IxreTia
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			// This guards against a nested update while one is running.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
-			if (!(Data is RoofSurfaceListData)) return UpdateDialogDataResult.DataTypeInvalid;
+			if (updatingDialogData) return UpdateDialogDataResult.UpdatingNotSuccessful;
+			if (!(Data is RoofSurfaceListData)) return UpdateDialogDataResult.DataOrSelectionNull;
 
 			UpdateDialogDataResult res;
 			// The flag is cleared before every return below, so the page keeps no update state.
@@ -104,7 +104,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			}
 			else
 			{
-				res = UpdateDialogDataResult.DataValidated;
+				res = UpdateDialogDataResult.UpdatingDone;
 			}
 			updatingDialogData = false;
 

@@ -327,12 +327,12 @@ namespace FenviVan.MelvaTix.IxreTia
 			// Guards against a re-entrant call while an update is already running.
 			if(updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoAction;
 			}
 
 			if(!(this.Data is WoodenPartListData))
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.UpdateFail;
 			}
 
 			UpdateDialogDataResult result;
@@ -343,7 +343,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			}
 			else
 			{
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.UpdateSucceed;
 			}
 			// The flag is cleared on both paths, so a later call is never blocked.
 			updatingDialogData = false;

@@ -181,14 +181,14 @@ namespace Torvolio.CaltaRa
 		{
 			// This guard prevents re-entry while data is being transferred. A re-entrant call
 			// applies nothing.
-			if ( updatingDialogData == true ) return UpdateDialogDataResult.NoOperation;
+			if ( updatingDialogData == true ) return UpdateDialogDataResult.NothingApplied;
 			updatingDialogData = true;
 
 			FoilAECProperties foilProperties = this.Data as  FoilAECProperties;
 			if ( foilProperties == null )
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Error;
 			}
             UpdateDialogDataResult result;
             if (updateDialogData)
@@ -201,11 +201,11 @@ namespace Torvolio.CaltaRa
 				foilProperties.IgnoreQuantities = this.chkNoQuantitites.Checked;
 				foilProperties.OnlyInOneFoilVisible = chkFoilVisibility.Checked;
 
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataApplied;
 			}
 			else
 			{
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DataRead;
 
 				this.edtName.Text				= foilProperties.ObjectName;
 				this.numLevel.Value				= foilProperties.Level;

@@ -131,7 +131,7 @@ namespace Torvolio.CaltaRa
 			{
 				// A call made while a transfer is already running returns at once, so the two
 				// directions never interleave.
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.UpdateSuppressed;
 			}
 			
 			updatingDialogData = true;
@@ -142,7 +142,7 @@ namespace Torvolio.CaltaRa
 				// The flag is cleared on every exit. If it stayed set, every later call would
 				// return UpdateSuppressed.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NoUpdatePerformed;
 			}
 
 
@@ -151,11 +151,11 @@ namespace Torvolio.CaltaRa
 			{
 				// Values from dialog edits [UI->Parameters]
 				properties.ObjectName = this.edtName.Text;
-				returnValue = UpdateDialogDataResult.DataValidated;
+				returnValue = UpdateDialogDataResult.UpdateSuccessful;
 			}
 			else
 			{
-                returnValue = UpdateDialogDataResult.DialogUpdated;
+                returnValue = UpdateDialogDataResult.ControlsUpdated;
 
 				// Parameters [Parameters->UI]
                 this.edtName.Text = properties.ObjectName;

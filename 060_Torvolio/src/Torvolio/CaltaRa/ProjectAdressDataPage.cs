@@ -92,11 +92,11 @@ namespace Torvolio.CaltaRa
 			// The guard stops re-entry caused by the TextChanged handlers firing while the
 			// controls are being filled.
 			if( updatingDialogData )
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Loop;
 
             ProjectAdressData dd = Data as ProjectAdressData;
             if (dd == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
 
 			// The flag stays set while values move in either direction and is cleared before
 			// returning.
@@ -114,7 +114,7 @@ namespace Torvolio.CaltaRa
                 editPostalCode.Text = dd.PostalCode;
                 editTown.Text      = dd.Town;
                 editRemarks.Text   = dd.Remarks;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Success;
             }
             else
             {
@@ -125,7 +125,7 @@ namespace Torvolio.CaltaRa
                 dd.PostalCode  = editPostalCode.Text;
                 dd.Town     = editTown.Text;
                 dd.Remarks  = editRemarks.Text;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataUpdated;
             }
             updatingDialogData = false;
 			return result;

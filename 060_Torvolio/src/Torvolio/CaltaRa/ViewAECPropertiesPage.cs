@@ -146,14 +146,14 @@ namespace Torvolio.CaltaRa
 		    // which raise DataChanged; while a transfer is running a nested call returns Nothing
 		    // instead of copying half-updated values.
 		    if( updatingDialogData )
-			    return UpdateDialogDataResult.NoOperation;
+			    return UpdateDialogDataResult.Nothing;
 
             ViewAECProperties viewAECProps = Data as ViewAECProperties;
 
             // Data of any other type, or null, makes the transfer fail without touching any
             // control.
             if( viewAECProps == null )
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
         
 		    // The flag is only reset at the end of this method, so an exception between here and
 		    // there leaves it set and every later transfer returns Nothing.
@@ -185,7 +185,7 @@ namespace Torvolio.CaltaRa
                 viewAECProps.StairArrowWidth = numStairArrowWidth.Value;
                 viewAECProps.StairArrowLength = numStairArrowLength.Value;
                 viewAECProps.StairCircleRadius = numStairCircleRadius.Value;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.EnableOK;
             }
 		    else					//ans Control weitergeben
 		    {

@@ -146,15 +146,15 @@ namespace Brivelin.PlugIns.SurfaceEditor
             // Reentry guard. Setting control values below raises change events that call back into
             // this method.
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
 
             if (this.surfaceProperties == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Invalid;
 
-            UpdateDialogDataResult result = UpdateDialogDataResult.NoOperation;
+            UpdateDialogDataResult result = UpdateDialogDataResult.Unchanged;
 
             if (!(this.Data.Parent is BaseSurface))
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Invalid;
 
             this.updatingDialogData = true;
 
@@ -182,7 +182,7 @@ namespace Brivelin.PlugIns.SurfaceEditor
                     }
 
                     this.surfaceProperties.Offset = this.numOffset.Value;
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.Changed;
                 }
                 else //Load the settings from the surface
                 {

@@ -66,12 +66,12 @@ namespace Torvolio.PlugIns.Quantities
 		{
 			if (this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChanges;
 			}
 			QuantitiesVisualizerProperties quantitiesVisualizerProperties = base.Data as QuantitiesVisualizerProperties;
 			if (quantitiesVisualizerProperties == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Undefined;
 			}
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -83,7 +83,7 @@ namespace Torvolio.PlugIns.Quantities
 				quantitiesVisualizerProperties.ShowDissectedVolumes = this.chkShowDissectedVolumes.Checked;
 				quantitiesVisualizerProperties.VolumeDissectionThreshold = this.numDissectionThreshold.Value;
 				quantitiesVisualizerProperties.VolumeOutputThreshold = this.numOutputThreshold.Value;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Saved;
 			}
 			else
 			{

@@ -135,11 +135,11 @@ namespace Torvolio.DalbeNia.FoilTransfer {
             // Reentry guard: the page writes to its controls while this flag is set, and those
             // writes must not be read back.
             if (updatingDialogData) {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Nothing;
             }
 
             if (_dialogData == null) {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.SilentError;
             }
 
             updatingDialogData = true;
@@ -168,7 +168,7 @@ namespace Torvolio.DalbeNia.FoilTransfer {
                     }
                 }
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DialogDataUpdated;
             }
             else {
                 txtCopyFoil.Text = _dialogData.TargetFoil != null ? _dialogData.TargetFoil.Name : string.Empty;

@@ -646,11 +646,11 @@ namespace FenviVan.MelvaTix.Elements.Common
             // back in here, so a nested call returns NothingDone instead of reading half-loaded
             // controls back into the properties.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NothingDone;
 
             AECNcNodeElementProperties mProps = Data as AECNcNodeElementProperties;
             if (mProps == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
 
             UpdateDialogDataResult result;
             if (updateDialogData == false)
@@ -746,7 +746,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                 mProps.Name = cboComponentTitle.Text;
                 mProps.SetComment(cboComment.Text, chkCommentInList.Checked);
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.PlacementNeeded;
                 // F5 makes UpdateBeamTool show the cursor without changing the cursor style. It
                 // also pushes the new sizes to the placement tool, or to the original element's
                 // preview when there is no tool.

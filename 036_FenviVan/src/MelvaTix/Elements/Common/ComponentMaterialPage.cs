@@ -127,12 +127,12 @@ namespace FenviVan.MelvaTix.Elements.Common
 			// write back half-set values.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Unmodified;
 			}
 			ComponentBaseProperties prop = this.Data as ComponentBaseProperties;
 			if (prop == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Failed;
 			}
 			UpdateDialogDataResult res;
 			// False means data to controls; true means controls to data.
@@ -157,7 +157,7 @@ namespace FenviVan.MelvaTix.Elements.Common
 						prop.ManuelStatus = man;
 					}
 				}
-				res = UpdateDialogDataResult.DataValidated;
+				res = UpdateDialogDataResult.PartialUpdate;
 			}
 			
 			// The check box caption follows its state in both directions.

@@ -168,12 +168,12 @@ namespace FenviVan.MelvaTix.Elements.Common
             // controls or tool.
             if (updatingDialogData == true)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Busy;
             }
 
             if ((this.Data as AECNcNodeElementProperties) == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Unhandled;
             }
 
             UpdateDialogDataResult result;
@@ -235,7 +235,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                     numDistance.Value = distance;
                 }
 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Read;
             }
             else	// *** read data from user controls ***
             {
@@ -263,7 +263,7 @@ namespace FenviVan.MelvaTix.Elements.Common
                     Torvolio.PrilaZo.Logging.Log(this, e.StackTrace, Torvolio.PrilaZo.LoggingType.Error);
                 }
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Applied;
             }
 
             // Cleared on both paths, so the guard at 486 never stays set after a normal return.

@@ -149,11 +149,11 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 			{
 				FlatRoofWindZoneProperties rod = this.Data as FlatRoofWindZoneProperties;
 				if(rod==null)
-					return UpdateDialogDataResult.DataTypeInvalid;
+					return UpdateDialogDataResult.eNothingChanged;
 				// Reentrancy guard. Writing control values here fires their change events, which
 				// call back into this method.
 				if(updatingDialogData)
-					return UpdateDialogDataResult.NoOperation;
+					return UpdateDialogDataResult.eNothingChanged;
 
 				updatingDialogData=true;
 				UpdateDialogDataResult res;
@@ -242,7 +242,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 						drawControl.RebuildTree(null, null);
 						previewCrtl.CreateDrawing(false);
 					}
-					res = UpdateDialogDataResult.DataValidated;
+					res = UpdateDialogDataResult.eOk_updateModel;
 				}
 				// Compares with a tolerance because the widths are doubles. Example: h = 5 and b =
 				// 8 gives "b < 2*h => e = b".
@@ -269,7 +269,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
 			catch
 			{
 			}
-			return UpdateDialogDataResult.NoOperation;
+			return UpdateDialogDataResult.eNothingChanged;
 		}
 
 		/// <summary>

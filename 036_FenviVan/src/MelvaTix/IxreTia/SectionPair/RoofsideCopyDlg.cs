@@ -476,14 +476,14 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 			// Doppelte Ausføhrung vermeiden
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChange;
 			}
 			updatingDialogData = true;
 			UpdateDialogDataResult res;
 			if (updateDialogData)
 			{
 				// Aus Dialog in Werte übertragen
-				res = UpdateDialogDataResult.DataValidated;
+				res = UpdateDialogDataResult.DialogDataTransferred;
 			}
 			else
 			{

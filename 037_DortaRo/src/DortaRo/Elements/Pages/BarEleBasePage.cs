@@ -451,11 +451,11 @@ namespace DortaRo.Elements.Pages
         protected override Torvolio.CyGUI.Base.UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Nothing;
 
             IBarNcBaseProperties bouProps = Data as IBarNcBaseProperties;
             if (bouProps == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
             UpdateDialogDataResult result;
             if (!updateDialogData)
             {
@@ -469,7 +469,7 @@ namespace DortaRo.Elements.Pages
                 bool isActive = bouProps.IsManuel(ComponentManuelFlags.geometrical);
                 boxManuelProcessing.Enabled = isActive;
                 btDeleteEdits.Enabled = isActive;
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Success;
             }
             else
             {
@@ -488,7 +488,7 @@ namespace DortaRo.Elements.Pages
                     Logging.Log(this, ex.StackTrace, LoggingType.Error);
                 }
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Update;
             }
             updatingDialogData = false;
             return result;

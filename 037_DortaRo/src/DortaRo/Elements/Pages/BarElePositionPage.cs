@@ -161,10 +161,10 @@ namespace DortaRo.Elements.Pages
       // Re-entrancy guard, because setting CheckedIndex or Value here can raise change events that
       // call back in.
       if(updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.NotUpdated;
       if(!(Data is BarNcBaseProperties))
-        return UpdateDialogDataResult.DataTypeInvalid;
-      UpdateDialogDataResult result = UpdateDialogDataResult.DataValidated;
+        return UpdateDialogDataResult.Failed;
+      UpdateDialogDataResult result = UpdateDialogDataResult.Updated;
       if(updateDialogData == false)
       {
         updatingDialogData = true;
@@ -219,7 +219,7 @@ namespace DortaRo.Elements.Pages
         {
           Logging.Log(this, ex.StackTrace, LoggingType.ExceptionCaught);
         }
-        result = UpdateDialogDataResult.DataValidated;
+        result = UpdateDialogDataResult.Updated;
       }
       updatingDialogData = false;
       return result;

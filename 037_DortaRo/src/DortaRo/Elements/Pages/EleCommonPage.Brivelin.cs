@@ -28,15 +28,15 @@ namespace DortaRo.Elements.Pages
     protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
     {
       if(updatingDialogData)
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.NotUpdated;
       IBarNcBaseProperties nc = Data as IBarNcBaseProperties;
       if(nc == null)
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.Failed;
       ComponentBaseProperties component = Data as ComponentBaseProperties;
       if(component == null)
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.Failed;
       updatingDialogData = true;
-      UpdateDialogDataResult result = UpdateDialogDataResult.DataValidated;
+      UpdateDialogDataResult result = UpdateDialogDataResult.Updated;
       if(updateDialogData == false)
       {
         cbTerm.Text = nc.Name;
@@ -65,7 +65,7 @@ namespace DortaRo.Elements.Pages
           component.ManuelStatus = status;
         }
 
-        result = UpdateDialogDataResult.DataValidated;
+        result = UpdateDialogDataResult.Updated;
       }
       ChangeChkText();
       updatingDialogData = false;

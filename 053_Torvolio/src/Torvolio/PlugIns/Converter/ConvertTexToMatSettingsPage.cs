@@ -64,7 +64,7 @@ namespace Torvolio.PlugIns.Converter
 		protected override UpdateDialogDataResult UpdateDialogData (bool bUpdateDialogData)
 		{
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Processing;
 
 			updatingDialogData = true;
 
@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.Converter
 			if (convertTexToMatSettings == null)
 			{
 				updatingDialogData = false;
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Ignored;
 			}
 
 			UpdateDialogDataResult retVal;
@@ -130,7 +130,7 @@ namespace Torvolio.PlugIns.Converter
 					convertTexToMatSettings.FileHandle = FileHandling.Replace;
 				}
 
-				retVal       = UpdateDialogDataResult.DataValidated;
+				retVal       = UpdateDialogDataResult.Updated;
 			}
 
 			// Now update the controls on this dialog page

@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.Converter
             // into this method, so a nested call returns at once without touching data or
             // controls.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Nothing;
             updatingDialogData = true;
             var dlgData = Data as ObjSettings;
             // ReSharper disable once UseIsOperator.1
@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.Converter
                 // The guard flag must be cleared on this early exit as well, or every later call
                 // would return Nothing and the page would never load or save again.
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.InvalidDialogData;
             }
             UpdateDialogDataResult result;
             // False copies the settings object into the controls; true copies the controls back
@@ -123,7 +123,7 @@ namespace Torvolio.PlugIns.Converter
                 numThickness.Value = dlgData.Depth;
                 chkTextureBothSided.Checked = dlgData.BothSided;
                 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.OK;
             }
             else
             {
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.Converter
                     dlgData.FileHandle = FileHandling.Keep;
                 if (optReplace.Checked)
                     dlgData.FileHandle = FileHandling.Replace;
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.UpdateDone;
             }
             // This runs after both directions, so the recursion box always ends up showing the
             // stored value, which in save mode was just written from that same box.

@@ -133,7 +133,7 @@ namespace Torvolio.PlugIns.Converter
 			// settings.
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.NoChange;
 			}
 			updatingDialogData = true;
 			ConverterSettings options = base.Data as ConverterSettings;
@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.Converter
 				// The flag is cleared before this early return as well, or every later call would
 				// return NoChange.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Failed;
 			}
 			UpdateDialogDataResult result;
 			// false loads the controls from the settings; true writes the controls back into the
@@ -247,7 +247,7 @@ namespace Torvolio.PlugIns.Converter
 				options.Shininess = numShininess.Value;
 				options.RotationZ = numRotateObject.Value;
 				options.RotateZ = chkRotateZ.Checked;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.PageChanged;
 			}
 			// In both directions the settings now match the controls, so enabling can follow the
 			// settings.

@@ -86,11 +86,11 @@ namespace Torvolio.PlugIns.StartWizard
             // back into this method through OnWizardPageChanged; without the flag the write-back
             // would overwrite the data being loaded.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Nothing;
 
             NewPlanData npd = Data as NewPlanData;
             if (npd == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.InternalError;
 
             updatingDialogData = true;
             UpdateDialogDataResult result;
@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.StartWizard
                 // Effect of change of dialog data - Verify inputs
                 VerifyInput();
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataOk;
             }
             else
             {
@@ -136,7 +136,7 @@ namespace Torvolio.PlugIns.StartWizard
                 optOuterDimensions.Checked = !npd.InnerDimensions;
                 chkSaveSettings.Checked = npd.SaveSettings;
 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.DataChanged;
             }
             updatingDialogData = false;
 

@@ -269,13 +269,13 @@ namespace Torvolio.PlugIns.StartWizard
             // not start a nested update.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Unrecognized;
             }
 
             var setupData = base.Data as NewProjectData;
             if (setupData == null)
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
             }
 
             this.updatingDialogData = true;
@@ -356,7 +356,7 @@ namespace Torvolio.PlugIns.StartWizard
                 // first item.
                 this.ParentWizard.CurrentPageIsLastPage =
                     this.optsetRoomType.CheckedIndex == this.optsetRoomType.Items.Count - 1;
-                retVal = UpdateDialogDataResult.DataValidated;
+                retVal = UpdateDialogDataResult.Successful;
             }
             else
             {

@@ -209,11 +209,11 @@ namespace Torvolio.PlugIns.StartWizard
             // Setting control values below raises ValueChanged and CheckedChanged, which route
             // back here through OnWizardPageChanged. This flag stops that recursion.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.UpdateOk;
 
             loNewRoofData = Data as NewRoofData;
             if (loNewRoofData == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.UpdateError;
             
             // The flag is cleared again inside ChangeControlEnableState, which always runs before
             // returning. Every exit after this point must pass through it, or the page stays
@@ -420,7 +420,7 @@ namespace Torvolio.PlugIns.StartWizard
                     }
                 }
 
-                lnResult = UpdateDialogDataResult.DataValidated;
+                lnResult = UpdateDialogDataResult.UpdateDataChanged;
 
 		#endregion update
             }

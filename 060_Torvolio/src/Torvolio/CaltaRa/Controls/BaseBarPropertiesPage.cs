@@ -84,11 +84,11 @@ namespace Torvolio.CaltaRa.Controls
 			// Re-entry guard: a call made while a transfer is running returns Cancel and changes
 			// nothing. Such a call can come, for example, from a change event raised by the
 			// assignments below.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (updatingDialogData) return UpdateDialogDataResult.Cancel;
 			BaseBarProperties targetData=this.Data as BaseBarProperties;
 			// Data of any other type is reported as UnknownData without touching a control or the
 			// bar.
-			if (targetData==null) return UpdateDialogDataResult.DataTypeInvalid;
+			if (targetData==null) return UpdateDialogDataResult.UnknownData;
 			
 			// The flag is cleared only at the end of this method, so every exit after this point
 			// has to pass that line.
@@ -123,7 +123,7 @@ namespace Torvolio.CaltaRa.Controls
 				
 				// Tells the caller the bar was written, as opposed to UpdatedControl for the load
 				// direction.
-				res=UpdateDialogDataResult.DataValidated;
+				res=UpdateDialogDataResult.UpdatedDialoglData;
 			}
 			
 			updatingDialogData=false;

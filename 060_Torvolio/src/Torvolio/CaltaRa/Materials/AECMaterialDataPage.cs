@@ -112,11 +112,11 @@ namespace Torvolio.CaltaRa.Materials
         {
             // This guard stops re-entry while values are pushed into the controls, for example
             // from change events raised by those controls.
-            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData) return UpdateDialogDataResult.None;
             var dialogData = Data as AECMaterialData;
             // Any Data other than AECMaterialData is reported as an error instead of being
             // ignored.
-            if (dialogData == null) return UpdateDialogDataResult.DataTypeInvalid;
+            if (dialogData == null) return UpdateDialogDataResult.Error;
 
             // The flag is reset only on the normal path. If a setter throws, it stays true and
             // later calls return None.
@@ -141,7 +141,7 @@ namespace Torvolio.CaltaRa.Materials
                 dialogData.ShearModulus = numShearModulus.Value;
                 dialogData.PoissonRatio = numPoissonRatio.Value;
                 dialogData.TemperatureStrainRatio = numTemperatureStrainRatio.Value;
-                retVal = UpdateDialogDataResult.DataValidated;
+                retVal = UpdateDialogDataResult.Updated;
             }
             else
             {

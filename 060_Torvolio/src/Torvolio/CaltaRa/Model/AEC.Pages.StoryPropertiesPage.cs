@@ -98,11 +98,11 @@ namespace Torvolio.CaltaRa.Model
             // Re-entrancy guard: setting editor values below can raise change events that call
             // back in here.
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Unknown;
             
             StoryProperties data = base.Data as StoryProperties;
             if (data == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
             Torvolio.CaltaRa.Elements.BaseCeiling aufboden = null;
             BStory parent = data.Parent as BStory;
             if (parent != null)
@@ -153,7 +153,7 @@ namespace Torvolio.CaltaRa.Model
                     data.Level = m_DoubleDecke - data.Height;
                     mEdit_FewHeightLevel.Value = data.Level;
                 }
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Read;
             }
             updatingDialogData = false;
             return result;

@@ -50,12 +50,12 @@ namespace Torvolio.CaltaRa.Model
 			// Re-entry guard: setting control values can raise change events that call back into
 			// this method; without the flag the transfer would recurse or overwrite the data
 			// half-way.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (updatingDialogData) return UpdateDialogDataResult.Ignored;
 			updatingDialogData = true;
 			ApartmentProperties roomProperties = Data as ApartmentProperties;
 			// The flag is cleared before the early return, otherwise every later call would be
 			// ignored.
-			if (roomProperties == null) { updatingDialogData = false; return UpdateDialogDataResult.DataTypeInvalid; }
+			if (roomProperties == null) { updatingDialogData = false; return UpdateDialogDataResult.Error; }
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
 			{
@@ -67,7 +67,7 @@ namespace Torvolio.CaltaRa.Model
 			{
 				roomProperties.ObjectName = txtName.Text;
 				roomProperties.IsEnclosed = chkIsEnclosed.Checked;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.DataTransferredToBaseObject;
 			}
 			updatingDialogData = false;
 			return result;

@@ -385,14 +385,14 @@ namespace Torvolio.CaltaRa.Model
       {
         // The Updating result tells the caller that a re-entrant call was ignored. Setting control
         // values below can raise events that call back in here.
-        return UpdateDialogDataResult.NoOperation;
+        return UpdateDialogDataResult.Updating;
       }
       var data = Data as RoomProperties;
       if (data == null)
       {
         // A page without RoomProperties data cannot load or save, and the guard flag is left
         // unset.
-        return UpdateDialogDataResult.DataTypeInvalid;
+        return UpdateDialogDataResult.Failure;
       }
       // The flag must be reset on every path after this point. An exception before the reset
       // leaves the page stuck returning Updating.
@@ -492,7 +492,7 @@ namespace Torvolio.CaltaRa.Model
           }
         }
         // Success is only reported from the save branch.
-        result = UpdateDialogDataResult.DataValidated;
+        result = UpdateDialogDataResult.Success;
       }
       // Resetting here re-enables later calls from outside the UI refresh.
       updatingDialogData = false;

@@ -62,7 +62,7 @@ namespace Torvolio.CaltaRa.Model
 			// Guard against re-entry: a nested call while an update is running returns Successful
 			// at once.
 			if (updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Successful;
 			updatingDialogData = true;
 
 			BuildingProperties data = base.Data as BuildingProperties;
@@ -71,7 +71,7 @@ namespace Torvolio.CaltaRa.Model
 				// The flag must be reset on every exit path, or every later update would return
 				// early.
 				updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.Unsuccessful;
 			}
 
             UpdateDialogDataResult result;
@@ -81,7 +81,7 @@ namespace Torvolio.CaltaRa.Model
 				txtName.Text = data.ObjectName;
 				chkClipAgainstTerrain.Checked = data.ClipAgainstTerrain;
 
-				result = UpdateDialogDataResult.DialogUpdated;
+				result = UpdateDialogDataResult.DataUpdated;
 			}
 			else
 			{

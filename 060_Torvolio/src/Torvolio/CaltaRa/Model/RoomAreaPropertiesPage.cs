@@ -203,12 +203,12 @@ namespace Torvolio.CaltaRa.Model
         {
             // This reentrancy barrier prevent recursive calls to UpdateDialogData when all
             // component events are unhooked. Having them unhooked will lead to a performance leap.
-            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData) return UpdateDialogDataResult.Success;
 
             RoomAreaProperties props = this.Data as RoomAreaProperties;
 
             if (props == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.UnknownError;
 
             // Raise reentrancy barrier
             updatingDialogData = true;
@@ -256,7 +256,7 @@ namespace Torvolio.CaltaRa.Model
                 // BoundaryType.
                 props.Bounds = (RoomAreaProperties.BoundaryType)this.cboBounds.SelectedIndex;
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Updated;
             }
 
             // Lower reentrancy barrier

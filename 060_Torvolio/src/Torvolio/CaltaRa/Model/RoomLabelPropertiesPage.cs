@@ -93,13 +93,13 @@ namespace Torvolio.CaltaRa.Model
         {
             // This reentrancy barrier prevent recursive calls to UpdateDialogData when all
             // component events are unhooked. Having them unhooked will lead to a performance leap.
-            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData) return UpdateDialogDataResult.Success;
 
             // Get the properties entity reference
             RoomLabelProperties props = this.Data as RoomLabelProperties;
 
             if (props == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.UnknownError;
 
             // Raise reentrancy barrier
             updatingDialogData = true;
@@ -143,7 +143,7 @@ namespace Torvolio.CaltaRa.Model
                         props.SetLabelPrefix(i, comboBox.Text);
                 }
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Updated;
             }
 
             // Lower reentrancy barrier

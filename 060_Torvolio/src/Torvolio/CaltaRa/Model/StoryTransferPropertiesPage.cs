@@ -95,13 +95,13 @@ namespace Torvolio.CaltaRa.Model
 			// buttons change the category tree.
 			if (this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Nothing;
 			}
 			StoryTransferProperties sct = this.Data as StoryTransferProperties;
 			// Returning here needs no reset, because the flag is not yet set.
 			if (sct == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NotSpecified;
 			}
 			this.updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -150,7 +150,7 @@ namespace Torvolio.CaltaRa.Model
 					// Only top-level nodes are visited, since the foil tree is filled flat.
 					this.TraceCheckedNodes(n);
 				}
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.UpdatedControlPanelData;
 			}
 			// The category tree and its buttons are usable only in Selection mode. The foil tree
 			// is usable only when not all foils are transferred.

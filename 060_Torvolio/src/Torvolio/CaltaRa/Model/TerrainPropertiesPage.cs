@@ -55,7 +55,7 @@ namespace Torvolio.CaltaRa.Model
 		{
 			if (this.updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.Nothing;
 			}
 			// The flag is set before the null check, so that branch must clear it itself.
 			this.updatingDialogData = true;
@@ -63,7 +63,7 @@ namespace Torvolio.CaltaRa.Model
 			if (tp == null)
 			{
 				this.updatingDialogData = false;
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NotSpecified;
 			}
 			UpdateDialogDataResult result;
 			if (!updateDialogData)
@@ -75,7 +75,7 @@ namespace Torvolio.CaltaRa.Model
 			{	// Update the data
 				// Writes the editor value back; the editor's configured range is -11000 to 9000.
 				tp.BaseHeight = this.numBaseHeight.Value;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.UpdatedControlPanelData;
 			}
 			this.updatingDialogData = false;
 			return result;

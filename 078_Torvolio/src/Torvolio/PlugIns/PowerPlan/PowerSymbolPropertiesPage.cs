@@ -133,9 +133,9 @@ namespace Torvolio.PlugIns.PowerPlan
             // This blocks re-entry while editors are being filled, because their change events
             // call back into this method.
             if (updatingDialogData)
-                return CyGUI.Base.UpdateDialogDataResult.NoOperation;
+                return CyGUI.Base.UpdateDialogDataResult.NoChangeForm;
             if (symbolProperties == null)
-                return CyGUI.Base.UpdateDialogDataResult.NoOperation;
+                return CyGUI.Base.UpdateDialogDataResult.Nothing;
 
             updatingDialogData = true;
 
@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.PowerPlan
                 symbolProperties.FixedPosition.z = numPosZ.Value;
                 symbolProperties.Object3D = IOManager.IORegistry[CyFileType.SymbolFile3D].DefaultPaths.GetRelativePath(catalogObject.File);
 
-                result = CyGUI.Base.UpdateDialogDataResult.DataValidated;
+                result = CyGUI.Base.UpdateDialogDataResult.UpdateBothForms;
             }
             // This runs after both loading and applying. When the aspect ratio is kept, one side
             // is recomputed from the symbol's aspect ratio and written back to the editors.

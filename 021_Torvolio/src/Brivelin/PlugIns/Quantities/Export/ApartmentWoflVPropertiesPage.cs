@@ -88,7 +88,7 @@ namespace Torvolio.PlugIns.Quantities.Export
         {
             // Prevent recursive calls
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.NoChange;
 
             // Get and check Property-Object
             ApartmentWoflVProperties p = Data as ApartmentWoflVProperties;
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             // The type check comes before the guard flag is set, so an early return leaves the
             // flag false.
             if (p == null)
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
 
             updatingDialogData = true;
 
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             {
                 p.IsEnclosed = chkIsEnclosed.Checked;
 
-                updateResult = UpdateDialogDataResult.DataValidated;
+                updateResult = UpdateDialogDataResult.InData;
             }
             // Update page with data from Data object
             else

@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.Quantities.Export
         {
             // avoid reentrance
             if (this.updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.Undefined;
             this.updatingDialogData = true;
 
             RoomBookExportData data = this.Data as RoomBookExportData;
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.Quantities.Export
                 // The flag must be cleared on this early return too, or every later call would
                 // return Undefined.
                 this.updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Failed;
             }
             
             // nothing to do here, data is handled directly          
@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             UpdateDialogDataResult result;
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Success;
             }
             else
             {

@@ -171,13 +171,13 @@ namespace Torvolio.PlugIns.Quantities.Export
         {
             // Re-entry guard: writing the checkboxes can raise change events that call back into
             // this method.
-            if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+            if (updatingDialogData) return UpdateDialogDataResult.Unknown;
             updatingDialogData = true;
             RoomBookDIN277ExportData rbd = Data as RoomBookDIN277ExportData;
             if (rbd == null)
             {
                 updatingDialogData = false;
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.NoProps;
             }
 
 
@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.Quantities.Export
             // the controls.
             if (updateDialogData)
             {
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.OK;
                 rbd.ShowArea = cbShowArea.Checked;
                 rbd.ShowVolume = cbShowVolume.Checked;
             }

@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				// them straight back.
 				if (updatingDialogData)
 				{
-					return UpdateDialogDataResult.NoOperation;
+					return UpdateDialogDataResult.None;
 				}
 
 				updatingDialogData = true;
@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				}
 				else
 				{
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.GetControls;
 					if (!chkManuelDivide.Checked)
 					{
 						rbd.SetManuelFlag(ComponentManuelFlags.ManuelDivide_NotFloor);
@@ -228,7 +228,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 			}
 			catch
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 			}
 		}
 

@@ -81,18 +81,18 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                 FenviVan.MelvaTix.IxreTia.Crease defaultCrease = roofShapeProperties.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
                 if (defaultCrease == null)
                 {
-                    return UpdateDialogDataResult.DataTypeInvalid;
+                    return UpdateDialogDataResult.Error;
                 }
                 FenviVan.MelvaTix.IxreTia.CorrugatedSheetCladdingData corrugatedSheetCladding = defaultCrease.CorrugatedSheetCladding;
                 if (corrugatedSheetCladding == null)
                 {
-                    return UpdateDialogDataResult.DataTypeInvalid;
+                    return UpdateDialogDataResult.Error;
                 }
                 // Re-entry guard: setting control values below raises change events that call back
                 // in here, and those calls return at once.
                 if (updatingDialogData)
                 {
-                    return UpdateDialogDataResult.DataTypeInvalid;
+                    return UpdateDialogDataResult.Error;
                 }
                 updatingDialogData = true;
                 UpdateDialogDataResult result;
@@ -152,7 +152,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                             }
                         }
                     }
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.Update;
                 }
                 // The group follows the checkbox, so the profile fields can be edited only while
                 // this cladding is switched on.
@@ -167,7 +167,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             {
                 // Any exception reports Error. The guard flag is then left set, so later calls
                 // also return Error.
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
             }
         }
 

@@ -80,17 +80,17 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                 FenviVan.MelvaTix.IxreTia.Crease defaultCrease = roofShapeProperties.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
                 if (defaultCrease == null)
                 {
-                    return UpdateDialogDataResult.DataTypeInvalid;
+                    return UpdateDialogDataResult.Error;
                 }
                 FenviVan.MelvaTix.IxreTia.StandingSeamData standingSeamData = defaultCrease.StandingSeamCladding;
                 if (standingSeamData == null)
                 {
-                    return UpdateDialogDataResult.DataTypeInvalid;
+                    return UpdateDialogDataResult.Error;
                 }
                 // Re-entry guard against the change events raised while controls are being set.
                 if (updatingDialogData)
                 {
-                    return UpdateDialogDataResult.DataTypeInvalid;
+                    return UpdateDialogDataResult.Error;
                 }
                 updatingDialogData = true;
                 UpdateDialogDataResult result;
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                             }
                         }
                     }
-                    result = UpdateDialogDataResult.DataValidated;
+                    result = UpdateDialogDataResult.Update;
                 }
                 // Unlike the corrugated page, Enabled is assigned on every call, not only when it
                 // changes.
@@ -155,7 +155,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             catch
             {
                 // On an exception the guard flag stays set, so later calls keep returning Error.
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.Error;
             }
         }
         private void Input_Load(object sender, EventArgs e)

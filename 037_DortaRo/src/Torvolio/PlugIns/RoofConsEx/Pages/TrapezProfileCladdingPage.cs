@@ -76,13 +76,13 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
             {
                 var data = Data as FenviVan.MelvaTix.Elements.Roof.RoofShapeProperties;
                 var crease = data.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
-                if (crease == null) return UpdateDialogDataResult.NoOperation;
+                if (crease == null) return UpdateDialogDataResult.NoChange;
 
                 var props = crease.TrapezCladding;
-                if (props == null) return UpdateDialogDataResult.NoOperation;
+                if (props == null) return UpdateDialogDataResult.NoChange;
                 // Guards against re-entry while controls are being filled, because setting a
                 // control value can raise events that call this method again.
-                if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+                if (updatingDialogData) return UpdateDialogDataResult.NoChange;
                 updatingDialogData = true;
 
                 UpdateDialogDataResult res;
@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                         this.prvLineProps.LineProperties = new CyGUI.Drawing.LineProperties(props.LineProps);
                     else this.prvLineProps.LineProperties.CopyValuesFrom(props.LineProps);
 
-                    res = UpdateDialogDataResult.DialogUpdated;
+                    res = UpdateDialogDataResult.DialogData;
                 } else
                 {
                     var props2 = crease.CorrugatedSheetCladding;
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                     if (this.prvLineProps.LineProperties != null)
                         props.LineProps.CopyValuesFrom(this.prvLineProps.LineProperties);
 
-                    res = UpdateDialogDataResult.DataValidated;
+                    res = UpdateDialogDataResult.UiData;
                 }
 
                 if (boxTrapezoidaleElement.Enabled != props.Create)
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
                 numWidthTop.MaxValue = numWidthLower.Value;
                 return res;
             }
-            catch { return UpdateDialogDataResult.NoOperation; }
+            catch { return UpdateDialogDataResult.NoChange; }
         }
 
         private void TrapezProfileCladdingPage_Load(object sender, EventArgs e)

@@ -440,13 +440,13 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		{
 			if (updatingDialogData)
 			{
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.OK;
 			}
 
 			BarArrangementData data = Data as BarArrangementData;
 			if (data == null)
 			{
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.DataError;
 			}
 
 			// Guard flag. Writing the numeric editors and the combo box below raises their change
@@ -462,7 +462,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					data.BarArrangement.DefaultProfile.Width = numProfileWidth.Value;
 					data.BarArrangement.DefaultProfile.Depth = numProfileDepth.Value;
 					data.BarArrangement.ComputeGeometry();
-					result = UpdateDialogDataResult.DataValidated;
+					result = UpdateDialogDataResult.DataChanged;
 				}
 				else
 				{

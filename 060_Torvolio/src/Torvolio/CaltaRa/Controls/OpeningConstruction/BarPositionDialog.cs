@@ -192,14 +192,14 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 		{
 			// Re-entry guard: any update raised while writing the editor values is ignored.
 			if (this.updatingDialogData)
-				return UpdateDialogDataResult.NoOperation;
+				return UpdateDialogDataResult.None;
 
 			// Data of another type reports NoChanges, unlike the re-entry case, which reports
 			// None.
 			BarArrangementData props = this.Data as BarArrangementData;
 			
 			if (props == null)
-				return UpdateDialogDataResult.DataTypeInvalid;
+				return UpdateDialogDataResult.NoChanges;
 
 			this.updatingDialogData = true;
 			try
@@ -211,7 +211,7 @@ namespace Torvolio.CaltaRa.Controls.OpeningConstruction
 					// Geometry is recomputed right away so the arrangement reflects the new value
 					// before the dialog reports UpdatedData.
 					props.BarArrangement.ComputeGeometry();
-					return UpdateDialogDataResult.DataValidated;
+					return UpdateDialogDataResult.UpdatedData;
 				}
 				else
 				{

@@ -493,13 +493,13 @@ namespace Torvolio.CaltaRa.Elements.InternalCladding
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if(updatingDialogData) {
-                return UpdateDialogDataResult.DataValidated;
+                return UpdateDialogDataResult.NoException;
             }
 
             BaseInternalCladdingProperties claddingProp = Data as BaseInternalCladdingProperties;
 
             if(claddingProp == null) {
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
             }
 
             updatingDialogData = true;
@@ -524,7 +524,7 @@ namespace Torvolio.CaltaRa.Elements.InternalCladding
                     m_cladHelper.AdjustLayout(claddingProp.Thickness);
                 }
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.DataApplied;
             }
 
             updatingDialogData = false;

@@ -40,9 +40,9 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 		protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
 		{
 			// Guards against re-entry while controls are being set, which can fire change events.
-			if (updatingDialogData) return UpdateDialogDataResult.NoOperation;
+			if (updatingDialogData) return UpdateDialogDataResult.None;
 			WireProperties data = Data as WireProperties;
-			if (data == null) return UpdateDialogDataResult.DataInvalid;
+			if (data == null) return UpdateDialogDataResult.Error;
 		    BaseWire wire    = data.Parent as BaseWire;
 		    updatingDialogData = true;
 			UpdateDialogDataResult result;
@@ -64,7 +64,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 				// The length and line style are not written back here; the preview edits LineProps
 				// directly.
 				data.WiringType = cboWiringType.SelectedIdentifier;
-				result = UpdateDialogDataResult.DataValidated;
+				result = UpdateDialogDataResult.Updated;
 			}
 			updatingDialogData = false;
 			return result;

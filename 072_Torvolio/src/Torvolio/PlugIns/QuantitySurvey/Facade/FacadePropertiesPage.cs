@@ -31,13 +31,13 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
         {
             if (this.updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.DataNotYetExchanged;
             }
             // Any data object that is not facade properties is refused before the re-entrancy flag
             // is set, so the flag is never left set by this path.
             if (!(this.Data is FacadeProperties))
             {
-                return UpdateDialogDataResult.DataTypeInvalid;
+                return UpdateDialogDataResult.DataUnusable;
             }
             // No page fields are exchanged in either direction; the flag only brackets the result
             // choice.
@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade
             UpdateDialogDataResult retVal;
             if (updateDialogData)
             {
-                retVal = UpdateDialogDataResult.DataValidated;
+                retVal = UpdateDialogDataResult.DataSuccessfullyApplied;
             }
             else
             {

@@ -1168,9 +1168,9 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
         protected override UpdateDialogDataResult UpdateDialogData(bool updateDialogData)
         {
             if (updatingDialogData)
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.None;
             if (data == null)
-                return UpdateDialogDataResult.DataInvalid;
+                return UpdateDialogDataResult.Failed;
             updatingDialogData         = true;
             UpdateDialogDataResult any;
             if (updateDialogData)
@@ -1243,7 +1243,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                     data.Rooms.Add(roomInfo);
                 curType.PowerSymbolProps.KeepAspectRatio    = !chkDistortedSize.Checked;
                 curType.LineColor                           = clrLineColor.Color;
-                any                                         = UpdateDialogDataResult.DataValidated;
+                any                                         = UpdateDialogDataResult.Successful;
             }
             else
             {

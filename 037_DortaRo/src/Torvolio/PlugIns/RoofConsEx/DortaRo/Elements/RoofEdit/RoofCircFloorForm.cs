@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
             // calls back here through DataChanged.
             if (updatingDialogData)
             {
-                return UpdateDialogDataResult.NoOperation;
+                return UpdateDialogDataResult.AlreadyUpdating;
             }
             UpdateDialogDataResult result;
             
@@ -123,7 +123,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
                 // roofGradient
                 this.numRoofGradient.Value = this.props.DefaultCrease.Pitch;
 
-                result = UpdateDialogDataResult.DialogUpdated;
+                result = UpdateDialogDataResult.Updated;
             }
             else
             {
@@ -144,7 +144,7 @@ namespace Torvolio.PlugIns.RoofConsEx.DortaRo.Elements.RoofEdit {
                 // the new gradient.
                 this.props.DefaultSection.CalcCreases();
 
-                result = UpdateDialogDataResult.DataValidated;
+                result = UpdateDialogDataResult.Applied;
             }
 
             updatingDialogData = false;
