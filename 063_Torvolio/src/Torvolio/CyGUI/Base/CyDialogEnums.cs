@@ -251,7 +251,6 @@ namespace Torvolio.CyGUI.Base
 		Apply,
 		ApplyValueSuccess,
 		Applyable,
-		Cancel,
 		Canceled,
 		CanceledDataError,
 		Cancelled,
@@ -491,5 +490,8 @@ namespace Torvolio.CyGUI.Base
 		// 060_Torvolio/src/Torvolio/CaltaRa/Elements/Wiring/WirePropertiesPage.cs answers Updated after writing the data where its
 		// twin 060_Torvolio/src/Brivelin/CyAEC/Elements/Wiring/WirePropertiesPage.cs answers Redraw
 		Updated = Redraw,
+		// 029_TorvolioPlugInsRoofConstruction/src/Openings/RoofWindowRepTopViewPage.cs answers a re-entered call with Cancel where its
+		// twin 051_Brivelin/src/Brivelin/PlugIns/ConstructionalParts/Openings/RoofWindowRepTopViewPage.cs answers Invalid
+		Cancel = Invalid,
 	}
 }
