@@ -22,17 +22,8 @@ namespace Torvolio.ZenlaFen.Tests
         {
             ProgramWindow.Run(window =>
             {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                window.InvokeToolClickEvent("New2DView");
-                System.Windows.Forms.Application.DoEvents();
-                View2D view = (View2D)window.ActiveMdiChild;
+                View2D view = StartWallTool(window);
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
-
-                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
-                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 Vector3[] corners = new[] { new System.Drawing.Point(100, 100), new System.Drawing.Point(300, 100),
                     new System.Drawing.Point(300, 250), new System.Drawing.Point(100, 250) }.Select(p => map.DCtoWC(p)).ToArray();
                 foreach (Vector3 corner in corners.Concat(new[] { corners[0] }))
@@ -74,17 +65,8 @@ namespace Torvolio.ZenlaFen.Tests
         {
             ProgramWindow.Run(window =>
             {
-                ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
-                window.InvokeToolClickEvent("New2DView");
-                System.Windows.Forms.Application.DoEvents();
-                View2D view = (View2D)window.ActiveMdiChild;
+                View2D view = StartWallTool(window);
                 ViewMap2D map = (ViewMap2D)view.ViewMap;
-
-                UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
-                window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
-                window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
-                    .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
                 Vector3 p1 = map.DCtoWC(new System.Drawing.Point(100, 100)), p2 = map.DCtoWC(new System.Drawing.Point(300, 100));
                 ProgramWindow.Point(p1.x, p1.y);
                 ProgramWindow.Point(p2.x, p2.y);
@@ -115,6 +97,70 @@ namespace Torvolio.ZenlaFen.Tests
                 Assert.Equal(2, walls.Count);
                 Assert.NotEqual(walls[0].ObjectGuid, walls[1].ObjectGuid);
             });
+        }
+
+        /// <summary>A wall drawn in a plan view, its properties dialog opened with Edit/Properties: the user chooses
+        /// a height of its own on the wall's page and types 2.85 into its field; OK gives the wall that height. Text
+        /// typed into the field instead ("abc") is not taken: the field goes back to the value it had, and OK leaves
+        /// the wall's height as it was.</summary>
+        [Fact]
+        public void AHeightTypedOnTheWallsPageIsTheWallsHeightAfterOk()
+        {
+            ProgramWindow.Run(window =>
+            {
+                View2D view = StartWallTool(window);
+                ViewMap2D map = (ViewMap2D)view.ViewMap;
+                Vector3 p1 = map.DCtoWC(new System.Drawing.Point(100, 100)), p2 = map.DCtoWC(new System.Drawing.Point(300, 100));
+                ProgramWindow.Point(p1.x, p1.y);
+                ProgramWindow.Point(p2.x, p2.y);
+                ProgramWindow.Key(view, Keys.Escape);
+                BaseWall wall = Walls(view).Single();
+                Assert.NotEqual(2.85, wall.Props.Height, 6);
+
+                foreach (string typed in new[] { "2.85", "abc" })
+                {
+                    CyApp.ActiveDocument.SelectObject(Walls(view).Single(), true);
+                    string shown = null;
+                    List<string> answered = ProgramWindow.Answering(form =>
+                    {
+                        Control page = ProgramWindow.AllControls(form).FirstOrDefault(c => c.GetType().Name == "WallPropertiesPage");
+                        if (page == null)
+                            return null;
+                        ProgramWindow.AllControls(page).OfType<RadioButton>().Single(r => r.Name == "rbHeight").PerformClick();
+                        TextBox field = ProgramWindow.AllControls(ProgramWindow.AllControls(page).Single(c => c.Name == "edtHeight")).OfType<TextBox>().Single();
+                        Raise(field, "OnEnter");
+                        field.Text = typed;
+                        Raise(field, "OnLeave");
+                        shown = field.Text;
+                        return ProgramWindow.Confirm(form);
+                    }, () => window.InvokeToolClickEvent("EditProperties"));
+                    Assert.Single(answered);
+                    Assert.Equal(2.85, Walls(view).Single().Props.Height, 6);
+                    Assert.Equal(2.85, double.Parse(shown.Split(' ')[0], System.Globalization.CultureInfo.CurrentCulture), 6);
+                }
+            });
+        }
+
+        /// <summary>A new document with a plan view, the constructional parts' wall tool started in it with its way
+        /// of drawing "Multi two points"; returns the view.</summary>
+        static View2D StartWallTool(Torvolio.ZenlaFen.MDIParent window)
+        {
+            ProgramWindow.Answering("OK", () => window.InvokeToolClickEvent("New"));
+            window.InvokeToolClickEvent("New2DView");
+            System.Windows.Forms.Application.DoEvents();
+            UltraToolbarsManager bars = window.Controls.OfType<UltraToolbarsDockArea>().First().ToolbarsManager;
+            window.InvokeToolClickEvent(bars.Toolbars["PlugIn"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Constructional parts").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["What"].Tools.Cast<ToolBase>().First(t => t.SharedProps.Caption == "Wall tool").Key);
+            window.InvokeToolClickEvent(bars.Toolbars["How"].Tools.Cast<ToolBase>()
+                .First(t => t.SharedProps.Caption == "Multi two points" && t.InstanceProps.Visible != Infragistics.Win.DefaultableBoolean.False).Key);
+            return (View2D)window.ActiveMdiChild;
+        }
+
+        /// <summary>Raises a focus event of a control (OnEnter, OnLeave) as the window system raises it.</summary>
+        static void Raise(Control control, string what)
+        {
+            typeof(Control).GetMethod(what, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                .Invoke(control, new object[] { System.EventArgs.Empty });
         }
 
         static List<BaseWall> Walls(View2D view)

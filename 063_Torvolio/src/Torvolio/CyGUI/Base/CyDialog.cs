@@ -190,7 +190,7 @@ namespace Torvolio.CyGUI.Base
                 return;
             // UpdateDialogData(true) reads the controls into the data; NoOperation, the base
             // result, changes nothing here.
-            switch (UpdateDialogData(true))
+            switch (CyDialogPage.Outcome(UpdateDialogData(true)))
             {
                 case UpdateDialogDataResult.DataValidated:
                     data.OnChanged(e);

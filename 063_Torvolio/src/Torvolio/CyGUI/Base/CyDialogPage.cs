@@ -382,7 +382,7 @@ namespace Torvolio.CyGUI.Base
 		{
 			if (dialogData == null || updatingDialogData)
 				return;
-			switch (UpdateDialogData(true))
+			switch (Outcome(UpdateDialogData(true)))
 			{
 				case UpdateDialogDataResult.DataValidated:
 					dialogData.OnChanged(e);
@@ -391,6 +391,71 @@ namespace Torvolio.CyGUI.Base
 					dialogData.Validated = false;
 					break;
 			}
+		}
+
+		/// <summary>
+		/// The outcome of UpdateDialogData(true) as OnDialogPageChanged and CyDialog.OnDialogChanged treat it. The
+		/// pages answer under their own names: those they give after taking the controls' values into the data count
+		/// as DataValidated, those they keep when writing the values into the data threw count as DataInvalid, and
+		/// any other answer stays as it is.
+		/// </summary>
+		internal static UpdateDialogDataResult Outcome(UpdateDialogDataResult result)
+		{
+			switch (result)
+			{
+				// the pages' own answers for the values taken (Success stands also for InData)
+				case UpdateDialogDataResult.Applied: case UpdateDialogDataResult.Apply: case UpdateDialogDataResult.Applyable:
+				case UpdateDialogDataResult.ApplyValueSuccess: case UpdateDialogDataResult.Changed:
+				case UpdateDialogDataResult.ChangedModel: case UpdateDialogDataResult.ChildExchanged:
+				case UpdateDialogDataResult.CollectValues: case UpdateDialogDataResult.ControlsToData:
+				case UpdateDialogDataResult.ControlsToDialogValues: case UpdateDialogDataResult.ControlsUpdated:
+				case UpdateDialogDataResult.Data: case UpdateDialogDataResult.DataApplied:
+				case UpdateDialogDataResult.DataChanged: case UpdateDialogDataResult.DataOk: case UpdateDialogDataResult.DataRead:
+				case UpdateDialogDataResult.DataSuccessfullyApplied: case UpdateDialogDataResult.DataToControls:
+				case UpdateDialogDataResult.DataToDisplay: case UpdateDialogDataResult.DataTransferredToBaseObject:
+				case UpdateDialogDataResult.DataUpdated: case UpdateDialogDataResult.DataValid:
+				case UpdateDialogDataResult.DialogData: case UpdateDialogDataResult.DialogDataTransferred:
+				case UpdateDialogDataResult.DialogDataUpdated: case UpdateDialogDataResult.DialogPageChanged:
+				case UpdateDialogDataResult.DialogToDataSuccessful: case UpdateDialogDataResult.Disseminated:
+				case UpdateDialogDataResult.EnableOK: case UpdateDialogDataResult.eOk_updateModel:
+				case UpdateDialogDataResult.fireGlobalUpdate: case UpdateDialogDataResult.FromControl:
+				case UpdateDialogDataResult.FromDialogToData: case UpdateDialogDataResult.GetControls:
+				case UpdateDialogDataResult.GetDialogDataOk: case UpdateDialogDataResult.ImageChanged:
+				case UpdateDialogDataResult.Modified: case UpdateDialogDataResult.NeedUpdateView: case UpdateDialogDataResult.OK:
+				case UpdateDialogDataResult.Ok: case UpdateDialogDataResult.OK_DataChanged:
+				case UpdateDialogDataResult.OkUpdateData: case UpdateDialogDataResult.PageChanged:
+				case UpdateDialogDataResult.PageDataCorrected: case UpdateDialogDataResult.PageRestart:
+				case UpdateDialogDataResult.ParamsAssigned: case UpdateDialogDataResult.PartialUpdate:
+				case UpdateDialogDataResult.PlacementNeeded: case UpdateDialogDataResult.PropertiesChanged:
+				case UpdateDialogDataResult.Read: case UpdateDialogDataResult.Recomputed:
+				case UpdateDialogDataResult.RefreshOthers: case UpdateDialogDataResult.Retrieved:
+				case UpdateDialogDataResult.Saved: case UpdateDialogDataResult.SaveDialogOnly:
+				case UpdateDialogDataResult.setDone: case UpdateDialogDataResult.Settings:
+				case UpdateDialogDataResult.SettingsChanged: case UpdateDialogDataResult.StoppedChanged:
+				case UpdateDialogDataResult.StoreDataFromUI: case UpdateDialogDataResult.SubObjectChanged:
+				case UpdateDialogDataResult.Success: case UpdateDialogDataResult.SuccessAndStop:
+				case UpdateDialogDataResult.Successful: case UpdateDialogDataResult.ToDataObject:
+				case UpdateDialogDataResult.TransferredDataFromControls: case UpdateDialogDataResult.UiData:
+				case UpdateDialogDataResult.Update: case UpdateDialogDataResult.UpdateBothForms:
+				case UpdateDialogDataResult.Updated: case UpdateDialogDataResult.updated:
+				case UpdateDialogDataResult.UpdateDataChanged: case UpdateDialogDataResult.UpdatedControlPanelData:
+				case UpdateDialogDataResult.UpdatedData: case UpdateDialogDataResult.UpdatedDataOK:
+				case UpdateDialogDataResult.UpdatedDialoglData: case UpdateDialogDataResult.UpdateDialogData:
+				case UpdateDialogDataResult.UpdateDialogDataOK: case UpdateDialogDataResult.UpdateDone:
+				case UpdateDialogDataResult.UpdateObject: case UpdateDialogDataResult.UpdateOk:
+				case UpdateDialogDataResult.UpdateStructures: case UpdateDialogDataResult.UpdateSucceed:
+				case UpdateDialogDataResult.UpdateSuccess: case UpdateDialogDataResult.UpdateSuccessful:
+				case UpdateDialogDataResult.UpdatingDone: case UpdateDialogDataResult.ValueChanged:
+				case UpdateDialogDataResult.ValueSet: case UpdateDialogDataResult.VisualParamChanged:
+				case UpdateDialogDataResult.WritePropertiesWarning: case UpdateDialogDataResult.WrittenToData:
+				case UpdateDialogDataResult.YES:
+					return UpdateDialogDataResult.DataValidated;
+				// the pages' own answers when writing the values into the data threw
+				case UpdateDialogDataResult.FailNoFurtherUpdate: case UpdateDialogDataResult.AllChanges:
+				case UpdateDialogDataResult.PostExecute:
+					return UpdateDialogDataResult.DataInvalid;
+			}
+			return result;
 		}
 
 		protected void OnDialogPageMayChanged(object sender, EventArgs e)
