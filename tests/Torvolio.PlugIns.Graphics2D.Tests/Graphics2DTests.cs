@@ -165,6 +165,9 @@ namespace Torvolio.PlugIns.Graphics2D.Tests
                 Assert.Single(Drawn<BaseTriangle>(view));
                 Assert.Same(tool, CyApp.ActiveDocument.ToolStack.Peek());
                 Assert.Equal(0, tool.Count);
+                // Enter with no new triangle begun makes none
+                ProgramWindow.Key(view, Keys.Enter);
+                Assert.Single(Drawn<BaseTriangle>(view));
             });
         }
 

@@ -104,11 +104,11 @@ namespace Torvolio.CyCore.Tools
 
 		/// <summary>
 		/// A complete triangle (the last point, Enter, Finish) is answered as Success, the name the
-		/// triangle tools take it under.
+		/// triangle tools take it under; Enter or Finish with no triangle begun ends the tool.
 		/// </summary>
-		private static Result Completed(Result result)
+		private Result Completed(Result result)
 		{
-			return result == Result.Done ? Result.Success : result;
+			return result == Result.Done && this.count > 0 && this.Triangle != null ? Result.Success : result;
 		}
 
 		/// <summary>
