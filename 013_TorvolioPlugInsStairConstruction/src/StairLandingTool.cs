@@ -82,11 +82,11 @@ namespace Torvolio.PlugIns.StairConstruction
 			// only after a forced refresh.
 			cursorW.Clear3D(viewMap);
 
-			UpdateAllViews(ViewUpdateReason.ClearCursor);
+			UpdateAllViews(ViewUpdateReason.Cursor);
 
 			cursorW.UpdateLandingCursor(currentPoint);
 
-			UpdateAllViews(ViewUpdateReason.InvalidateView);
+			UpdateAllViews(ViewUpdateReason.Force);
 
 			cursorW.Draw3D(viewMap, Vector3.zeroVector);
 		}
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
 		public override void ToggleInputMode()
 		{
-			UpdateAllViews(ViewUpdateReason.ClearCursor);
+			UpdateAllViews(ViewUpdateReason.Cursor);
 			
 			// Cycles 0, 1, 2, then back to 0; CreateElement passes this to the stair as its input
 			// mode.

@@ -91,10 +91,10 @@ namespace Torvolio.PlugIns.StairConstruction
             // stale stair image is left behind.
             cursorStair.Clear3D(viewMap);
             // Update all views
-            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+            this.UpdateAllViews(ViewUpdateReason.REGULAR);
             cursorStair.UpdateCursor(this.currentPoint);
             // Update all views
-            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+            this.UpdateAllViews(ViewUpdateReason.ALL);
             cursorStair.Draw3D(viewMap, Vector3.zeroVector);
         }
 
@@ -127,7 +127,7 @@ namespace Torvolio.PlugIns.StairConstruction
 
         public override void ToggleInputMode()
         {
-            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+            this.UpdateAllViews(ViewUpdateReason.REGULAR);
             // Cycles the stair side through the enum values from the first up to the last, then
             // wraps back to the first.
             this.side += 1;

@@ -193,7 +193,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                 }
                 // After the repaint, the foil and the document are both flagged as modified so the
                 // change gets saved.
-                v.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, null);
+                v.Document.UpdateAllViews(ViewUpdateReason.RepaintNeeded, null);
 
                 v.ActiveFoil.Modified = true;
                 v.Document.IsModified = true;

@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 					this.cursor = new CursorBaseObject(this, this.objects, this.referencePoint);
 
-					UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+					UpdateAllViews(ViewUpdateReason.reasonQuick);
 					return Result.GoOn;
 				}
 				else

@@ -162,7 +162,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 					this.cursor = new RotateBuildingCursor(this, this.objects, this.outlines, this.referencePoint);
 
-					UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+					UpdateAllViews(ViewUpdateReason.reasonQuick);
 					return Result.GoOn;
 				}
 				else

@@ -371,9 +371,9 @@ namespace Torvolio.PlugIns.RoofConstruction
           {
             // The old cursor must be erased before its shape changes, or stale geometry stays on
             // screen.
-            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+            this.UpdateAllViews(ViewUpdateReason.CursorErase);
             curDorm.UpdateCursor();
-            this.UpdateAllViews(ViewUpdateReason.DrawCursor);
+            this.UpdateAllViews(ViewUpdateReason.CursorDraw);
           }
         }
         return Tool.Result.GoOn;

@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             else
             {
-                base.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, currentViewMap);
+                base.Document.UpdateAllViews(ViewUpdateReason.TOOLCHANGED, currentViewMap);
                 base.Document.ToolStack.Pop(Result.Abort);
             }
         }
@@ -100,7 +100,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                 IViewMapGeo viewMapGeo2 = view.ViewMap as IViewMapGeo;
                 cursor.Clear3D(viewMapGeo2);
             }
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.STANDARD);
             Vector3 point2 = null;
             // The section is picked again on each move so that TransferPoint works on the section
             // under the relative point.

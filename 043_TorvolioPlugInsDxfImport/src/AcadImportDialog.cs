@@ -100,7 +100,7 @@ public class AcadImportDialog : CyDialog
         }
 
         viewMap2D.ZoomAll();
-        viewMap2D.UpdateView(ViewUpdateReason.InvalidateView, viewMap2D);
+        viewMap2D.UpdateView(ViewUpdateReason.png, viewMap2D);
     }
 
     protected override void Dispose(bool disposing)
@@ -182,7 +182,7 @@ public class AcadImportDialog : CyDialog
         if (viewMap != null)
         {
             viewMap.OnMouseWheel(sender, e);
-            viewMap.UpdateView(ViewUpdateReason.InvalidateView, viewMap);
+            viewMap.UpdateView(ViewUpdateReason.png, viewMap);
         }
     }
 
@@ -200,7 +200,7 @@ public class AcadImportDialog : CyDialog
     {
         // Null-conditional calls keep key handling harmless before the view has loaded.
         viewMap?.ProcessDialogKey(e.KeyData);
-        viewMap?.UpdateView(ViewUpdateReason.InvalidateView, viewMap);
+        viewMap?.UpdateView(ViewUpdateReason.po, viewMap);
     }
 
     private void ImportOptionsSelector_ImportOptionsChanged(object sender, ImportOptionsChangedEventArgs e)

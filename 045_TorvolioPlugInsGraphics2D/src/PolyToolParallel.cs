@@ -126,7 +126,7 @@ namespace Torvolio.PlugIns.Graphics2D
         if (Torvolio.CyMath.Util.NearEqual(this.distance, value))
           return;
         this.distance = value;
-        this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+        this.UpdateAllViews(ViewUpdateReason.UpdateMisc);
       }
     }
 

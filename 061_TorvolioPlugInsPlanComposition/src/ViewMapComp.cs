@@ -386,7 +386,7 @@ namespace Torvolio.PlugIns.PlanComposition {
 
          // Invalidate repaints the whole child rectangle through the form's normal paint path
          // instead of drawing directly.
-         if (reason == ViewUpdateReason.InvalidateView) {
+         if (reason == ViewUpdateReason.Invalidate) {
             System.Drawing.Rectangle r = this.planChild.ChildRect;
             viewForm.Invalidate(r);
             viewForm.Update();
@@ -414,13 +414,13 @@ namespace Torvolio.PlugIns.PlanComposition {
             case ViewUpdateReason.Normal:
                base.UpdateView(reason, viewMap, graphics);
                break;
-            case ViewUpdateReason.ChangeInView:
+            case ViewUpdateReason.New:
                base.UpdateView(reason, viewMap, graphics);
                break;
             case ViewUpdateReason.Wait:
                base.UpdateView(reason, viewMap, graphics);
                break;
-            case ViewUpdateReason.InvalidateView:
+            case ViewUpdateReason.Repaint:
                base.UpdateView(reason, viewMap, graphics);
                break;
             default:

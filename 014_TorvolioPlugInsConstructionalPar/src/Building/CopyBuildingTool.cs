@@ -138,7 +138,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 				optionsControl = new ToolMoveBuildingOptionsControl(this, false, false, true);
 				optionsControl.FocusMe = false;
 				cursor = new CursorBaseObject(this, objectsToCopy, translationStart);
-				UpdateAllViews(ViewUpdateReason.InvalidateView);
+				UpdateAllViews(ViewUpdateReason.eFull);
 				return Result.GoOn;
 			}
 			UpdateAllViews(ViewUpdateReason.eNone);

@@ -186,9 +186,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 startPoint = new Vector3(this.currentPoint);
 
                 optionsControl = new ToolMoveBuildingOptionsControl(this, false, false, true);
-                UpdateAllViews(ViewUpdateReason.InvalidateView);
+                UpdateAllViews(ViewUpdateReason.RecalcLevel);
                 cursor = new CursorBaseObject(this, objectsToCopy, startPoint);
-                UpdateAllViews(ViewUpdateReason.InvalidateView);
+                UpdateAllViews(ViewUpdateReason.Draw);
                 return Result.GoOn;
             }
             else
@@ -227,7 +227,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public override void OnDeactivate(Result result)
         {
             base.OnDeactivate(result);
-            UpdateAllViews(ViewUpdateReason.ClearCursor);
+            UpdateAllViews(ViewUpdateReason.ToolDeactivation);
         }
 
         #endregion

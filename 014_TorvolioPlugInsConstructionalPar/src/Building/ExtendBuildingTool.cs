@@ -492,11 +492,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             else
             {
-                UpdateAllViews(ViewUpdateReason.ChangeInView);
+                UpdateAllViews(ViewUpdateReason.urName);
                 // The new cursor gets the reference point and the lowest level found when picking.
                 var extendBuildingCursor = new ExtendBuildingCursor(this, Points[3], minLevel);
                 cursor = extendBuildingCursor;
-                UpdateAllViews(ViewUpdateReason.InvalidateView);
+                UpdateAllViews(ViewUpdateReason.urAll);
             }
         }
 

@@ -87,7 +87,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 this.UpdateAllViews(ViewUpdateReason.ObjectManipulation);
                 this.cursor = new CursorBaseObject(this, this.objects, this.startPoint);
 
-                this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+                this.UpdateAllViews(ViewUpdateReason.ChangeMouseCursor);
                 return Result.GoOn;
             }
 

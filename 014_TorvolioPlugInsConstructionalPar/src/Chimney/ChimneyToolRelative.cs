@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
       {
         // After a cancel or abort the views are refreshed and this tool removes itself from the
         // stack.
-        Document.UpdateAllViews(ViewUpdateReason.InvalidateView, currentViewMap);
+        Document.UpdateAllViews(ViewUpdateReason.InsertingObjects, currentViewMap);
         Document.ToolStack.Pop(Result.Abort);
       }
     }

@@ -90,7 +90,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     void DrawBase()
     {
       // init view for instantiation
-      UpdateAllViews(ViewUpdateReason.InvalidateView);
+      UpdateAllViews(ViewUpdateReason.CYUPDATE_2DALL);
 
       ViewMan2D vm = currentViewMap.ViewMan as ViewMan2D;
       if (vm == null) 

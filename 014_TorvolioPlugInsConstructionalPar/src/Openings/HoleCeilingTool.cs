@@ -101,7 +101,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             // Views are refreshed before the check, so they update even when the click is outside
             // a ceiling.
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.ForeignDocument);
             if (insertionCeiling == null)
             {
                 return Result.Done;

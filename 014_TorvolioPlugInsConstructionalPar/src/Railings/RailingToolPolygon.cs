@@ -293,14 +293,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		    inputModes[Poly.PointCount - 1] = mode;
 		    }
 
-		UpdateAllViews( ViewUpdateReason.ReplaceCursor );
+		UpdateAllViews( ViewUpdateReason.ToolTip );
 		}
 
 	    public override void UpdateAllViews( ViewUpdateReason reason )
 		{
 
 
-		if( reason == ViewUpdateReason.ReplaceCursor )
+		if( reason == ViewUpdateReason.ToolTip )
 		    {
 		    RailingCursor cI = cursor as RailingCursor;
 		    if( cI != null )

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 if (viewmansWereEnabled)
                     document.EnableAllViewMans(true);
-                UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+                UpdateAllViews(ViewUpdateReason.NewCursorPosition);
             }
 
             return Tool.Result.Done;

@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         {
             base.OnDeactivate(result);
 
-            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            UpdateAllViews(ViewUpdateReason.ShowingToolCursor);
             HighlightWalls(false);
         }
 
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (wallDirection == null || !wallDirection.NearEqual(newDir))
             {
                 wallDirection = newDir;
-                UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+                UpdateAllViews(ViewUpdateReason.ShowingToolBaseScreenLinesDirect);
             }
 
             return Result.GoOn;
@@ -286,7 +286,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if (wallDirection == null || !wallDirection.NearEqual(newDir))
                     wallDirection = newDir;
             }
-            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            UpdateAllViews(ViewUpdateReason.ShowingToolBaseScreenLinesDirect);
         }
 
         private void DoExtendWall()
@@ -383,7 +383,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void UpdateCursor()
         {
-            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            UpdateAllViews(ViewUpdateReason.ShowingToolCursor);
             if (wall == null)
             {
                 // Without a chosen wall the plain picking cursor is used.

@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // The chosen wall no longer exists, so the selection is cleared.
             currentObject = null;
             CurrentWall = null;
-            this.UpdateAllViews(CyCore.ViewUpdateReason.InvalidateView);
+            this.UpdateAllViews(CyCore.ViewUpdateReason.GeometryUpdate);
             return Result.GoOn;
         }
         protected override void CreateCursorLines3D(IViewMapGeo viewMap)

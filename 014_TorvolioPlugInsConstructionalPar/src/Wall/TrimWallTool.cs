@@ -375,7 +375,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             {
                 cursor = new TrimWallCursor(this);
             }
-            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+            this.UpdateAllViews(ViewUpdateReason.END_RECALC);
         }
     }
 }

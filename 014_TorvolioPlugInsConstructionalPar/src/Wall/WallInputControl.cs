@@ -142,7 +142,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				// produced.
 				base.ParentTool.CurrentTransferPoint.z = base.ParentTool.CurrentPoint.z;
 				base.ParentTool.TransferPoint();
-				base.ParentTool.UpdateAllViews(ViewUpdateReason.InvalidateView);
+				base.ParentTool.UpdateAllViews(ViewUpdateReason.PluginPaint);
 			}
 			// The host form is closed even when no point could be computed.
 			Form form = base.ParentForm;
@@ -262,14 +262,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						base.ParentTool.LastTransferPoint.CopyValuesFrom(vector);
 					}
 				}
-				base.ParentTool.UpdateAllViews(ViewUpdateReason.InvalidateView);
-				base.ParentTool.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+				base.ParentTool.UpdateAllViews(ViewUpdateReason.PluginPaint);
+				base.ParentTool.UpdateAllViews(ViewUpdateReason.MoveLast3DPointCalculations);
 			}
 		}
 
 		private void OnMouseEnterControl(object sender, EventArgs e)
 		{
-			base.ParentTool.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+			base.ParentTool.UpdateAllViews(ViewUpdateReason.MoveLast3DPointCalculations);
 		}
 
 		private void btnFocus_Click(object sender, EventArgs e)

@@ -445,7 +445,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				{
 					UpdateCurrentFields(viewMap, pt.X, pt.Y);
 					UpdateSnapInfo();
-                    viewMap.UpdateView(ViewUpdateReason.InvalidateView, viewMap);
+                    viewMap.UpdateView(ViewUpdateReason.REPAINT_ALL, viewMap);
                     DrawCursor(vm2d.ViewControl.CreateGraphics(), viewMap, this.CurrentPoint);
 				}
 			}
@@ -646,7 +646,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void RebuildNewCursor()
         {
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.REPAINT_ALL);
             WallCursor wallCursor = cursor as WallCursor;
             if (wallCursor != null)
             {

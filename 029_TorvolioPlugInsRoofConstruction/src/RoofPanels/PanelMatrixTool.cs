@@ -318,10 +318,10 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         /// </summary>
         internal void UpdateAllViews()
         {
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.Modified);
             UpdateCursor(null);
             UpdateCursor3D();
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.Options);
         }
 
         public override Result Finish(bool aborted)

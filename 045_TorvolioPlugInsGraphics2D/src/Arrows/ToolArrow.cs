@@ -103,7 +103,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
         {
             // Refreshes the views before inserting, so the rubber-band preview does not stay on
             // screen.
-            UpdateAllViews(ViewUpdateReason.ChangeInView);
+            UpdateAllViews(ViewUpdateReason.General);
 
             bool flag = false;
             ViewMan2D viewMan2D = startViewMap.ViewMan as ViewMan2D;
@@ -156,7 +156,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 
         void ApplyProperties()
         {
-            UpdateAllViews(ViewUpdateReason.ChangeInView);
+            UpdateAllViews(ViewUpdateReason.General);
             // Reinitialising the arrow cursor makes the preview show the new settings.
             if(cursor is CursorArrow)
                 ((CursorArrow)cursor).Initialize();

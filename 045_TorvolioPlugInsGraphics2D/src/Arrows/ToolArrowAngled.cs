@@ -69,19 +69,19 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
 		private void OnApply()
 		{
             // Draw a "Gomilla" before removing it
-            this.UpdateAllViews(ViewUpdateReason.ChangeInView);
+            this.UpdateAllViews(ViewUpdateReason.Standard);
 
             // Quit the gomilla if it's an ArrowCursor
             if (this.cursor is CursorArrow cursor) cursor.Initialize();
 
             // Do a complete redraw
-            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+            this.UpdateAllViews(ViewUpdateReason.Complete);
         }
 
         private void CreateObject()
 		{
             // Draw a "Gomilla" before removing it
-            this.UpdateAllViews(ViewUpdateReason.ChangeInView);
+            this.UpdateAllViews(ViewUpdateReason.Standard);
 
             // Check is Active map is a View Specific one
             bool ViewSpecific = false;

@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     /// </summary>
     public void UpdateCursor()
     {
-      UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+      UpdateAllViews(ViewUpdateReason.Settings);
 
       var copyParallelCursor = cursor as CursorCopyParallel;
       if (copyParallelCursor != null)

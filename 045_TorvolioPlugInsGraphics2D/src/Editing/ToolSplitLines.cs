@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			UpdateAllViews(ViewUpdateReason.ChangeInView);
+			UpdateAllViews(ViewUpdateReason.Update);
 			currentPoint = point;
 
 			CursorSplitLines cur = cursor as CursorSplitLines;

@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     protected override Result TransferPoint(Vector3 point)
     {
       // Needed to keep the current point updated
-      UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+      UpdateAllViews(ViewUpdateReason.Settings);
 
       currentPoint = point;
 

@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			UpdateAllViews(ViewUpdateReason.ChangeInView);
+			UpdateAllViews(ViewUpdateReason.Update);
 			currentPoint = point;
 
 			CursorTrimTwoLines cur = cursor as CursorTrimTwoLines;

@@ -169,7 +169,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     public override Result Finish(bool aborted)
     {
       // Redraw views
-      UpdateAllViews(ViewUpdateReason.InvalidateView);
+      UpdateAllViews(ViewUpdateReason.GeometryChanged);
 
       // Regular Finish
       Result res = base.Finish(aborted);
@@ -364,7 +364,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         #region Overrides
         public override void UpdateAllViews(ViewUpdateReason reason)
         {
-            if (reason == ViewUpdateReason.ReplaceCursor)
+            if (reason == ViewUpdateReason.FastGeometryChanged)
             {
                 // Update extended cursor
                 FenceCursor fenceCursor = cursor as FenceCursor;
@@ -557,7 +557,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 SceneManager.DisposeSceneNode(extCursor.VisuObject);
             }
 
-            UpdateAllViews(ViewUpdateReason.ClearCursor);
+            UpdateAllViews(ViewUpdateReason.ClearVisualElements);
         }
 
 
@@ -577,7 +577,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             }
 
             // Redraw cursor
-            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            UpdateAllViews(ViewUpdateReason.FastGeometryChanged);
         }
     }
 }

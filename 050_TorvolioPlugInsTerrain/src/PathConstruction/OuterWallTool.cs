@@ -84,7 +84,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         /// </summary>
         public override Result Finish(bool aborted)
         {
-            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+            this.UpdateAllViews(ViewUpdateReason.Force);
             Result result = base.Finish(aborted);
             if (!aborted)
             {
@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         public override void UpdateAllViews(ViewUpdateReason reason)
         {
-            if (reason == ViewUpdateReason.ReplaceCursor)
+            if (reason == ViewUpdateReason.MoveCursor)
             {
                 OuterWallCursor cursor = base.cursor as OuterWallCursor;
                 if (cursor != null)
@@ -335,7 +335,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 cursor.VisuObject.RemoveChildren();
                 SceneManager.DisposeSceneNode(cursor.VisuObject);
             }
-            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+            this.UpdateAllViews(ViewUpdateReason.DeactivateTool);
         }
 
         /// <summary>
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             {
                 this.mode = InputMode.Axis;
             }
-            this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            this.UpdateAllViews(ViewUpdateReason.MoveCursor);
         }
 
         public InputMode Mode

@@ -245,21 +245,21 @@ namespace Torvolio.PlugIns.PlanComposition.Plan
 					}
 				}
 				break;
-			case ViewUpdateReason.ReplaceCursor:
+			case ViewUpdateReason.CursorReplace:
 				if (!flag || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.ReplaceCursor(graphics, this);
 					return;
 				}
 				break;
-			case ViewUpdateReason.DrawCursor:
+			case ViewUpdateReason.CursorDraw:
 				if (!flag || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.DrawCursor(graphics, this);
 					return;
 				}
 				break;
-			case ViewUpdateReason.DrawOldCursor:
+			case ViewUpdateReason.CursorDrawOld:
 				if (!flag || (tool != null && tool.IsContextValid(this)))
 				{
 					this.ToolStack.DrawOldCursor(graphics, this);

@@ -687,7 +687,7 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                 //
                 PlanChildProps.P1 = wcMin;
                 PlanChildProps.P2 = wcMax;
-                vmpChild.UpdateView(ViewUpdateReason.InvalidateView, vmpChild);
+                vmpChild.UpdateView(ViewUpdateReason.ViewReset, vmpChild);
                 return;
             }
             // else

@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     {
       this.Poly.Points.Add(this.RestrictedLine.p2);
       this.currentPoint.CopyValuesFrom(this.RestrictedLine.p2);
-      UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+      UpdateAllViews(ViewUpdateReason.TemporaryDataChanged);
     }
   }
 
@@ -209,7 +209,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
   /// </summary>
   public override Result Finish(bool aborted)
   {
-   this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+   this.UpdateAllViews(ViewUpdateReason.NeedRepaint);
    Result toolResult = base.Finish(aborted);
    if (!aborted)
    {
@@ -377,7 +377,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
   public override void UpdateAllViews(ViewUpdateReason reason)
   {
 
-   if(reason == ViewUpdateReason.ReplaceCursor)
+   if(reason == ViewUpdateReason.TemporaryDataChanged)
    {
     SweepFreeCursor cu = this.cursor as SweepFreeCursor;
     if(cu != null)
@@ -456,7 +456,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       RestrictedLine = null;
       this.ToolConstraintStack.Clear();
     }
-    UpdateAllViews(ViewUpdateReason.InvalidateView);
+    UpdateAllViews(ViewUpdateReason.NeedRepaint);
     return result;
   }
 
@@ -506,7 +506,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
      CyVisu.Public.SceneManager.DisposeSceneNode(cu.VisuObject);
    }
 
-   this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+   this.UpdateAllViews(ViewUpdateReason.ToolChanged);
   }
 
 

@@ -136,7 +136,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     public override void UpdateAllViews (Torvolio.CyCore.ViewUpdateReason reason)
     {
       // The preview is only recomputed on pointer moves, not for every view update.
-      if (Torvolio.CyCore.ViewUpdateReason.ReplaceCursor == reason)
+      if (Torvolio.CyCore.ViewUpdateReason.PointerMove == reason)
       {
         SweepCursor sweepCursor = this.cursor as SweepCursor;
         if (null != sweepCursor)

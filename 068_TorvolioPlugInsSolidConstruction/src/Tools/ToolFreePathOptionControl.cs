@@ -115,7 +115,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 // With a length the segment is placed at once and the window stays open for the
                 // next direction.
                 freePathTool.ChangeInputDirection(MathUtil.NormalizeAngle(numVertValue.Value), MathUtil.NormalizeAngle(numHoriValue.Value), numLength.Value);
-                freePathTool.UpdateAllViews(ViewUpdateReason.InvalidateView);
+                freePathTool.UpdateAllViews(ViewUpdateReason.NewObjects);
             }
             else
             {

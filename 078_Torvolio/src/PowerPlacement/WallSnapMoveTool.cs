@@ -195,7 +195,7 @@ namespace PowerPlacement
 			finally
 			{
 				// Views are refreshed even when the method returns early or throws.
-				UpdateAllViews(ViewUpdateReason.InvalidateView);
+				UpdateAllViews(ViewUpdateReason.BeforeAnything);
 			}
 		}
 	}

@@ -80,13 +80,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             }
 
             _sourceViewMap.ProcessDialogKey(e.KeyData);
-            _sourceViewMap.UpdateView(ViewUpdateReason.InvalidateView, _sourceViewMap);
+            _sourceViewMap.UpdateView(ViewUpdateReason.Resize, _sourceViewMap);
         }
 
         private void EventMouseWheel(object sender, MouseEventArgs e)
         {
             _sourceViewMap?.OnMouseWheel(sender, e);
-            _sourceViewMap?.UpdateView(ViewUpdateReason.InvalidateView, _sourceViewMap);
+            _sourceViewMap?.UpdateView(ViewUpdateReason.Zoom, _sourceViewMap);
         }
 
         private void EventMouseMove(object sender, MouseEventArgs e)

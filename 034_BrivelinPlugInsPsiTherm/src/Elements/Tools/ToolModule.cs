@@ -223,7 +223,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
                     bool b = this.ToolConstraintStack.ConstrainPoint(this, ref curP);
                 }
 
-                this.UpdateAllViews(ViewUpdateReason.DrawCursor);
+                this.UpdateAllViews(ViewUpdateReason.cursorMove);
             }
             catch (Exception ex)
             {

@@ -465,12 +465,12 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             if (Points.Count <= 1 || m_hittedEdges == null || m_hittedEdges.Count <= 0)
                 return;
 
-            this.UpdateAllViews(ViewUpdateReason.DrawCursor);
+            this.UpdateAllViews(ViewUpdateReason.cursorMove);
 
             ExtendPsiDetailCursor diagCursor = new ExtendPsiDetailCursor(this, Points[1], folderHeight);
             cursor = diagCursor;
 
-            this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            this.UpdateAllViews(ViewUpdateReason.cursorReplace);
         }
 
         public void UpdateTranslation(Vector3 curPoint)

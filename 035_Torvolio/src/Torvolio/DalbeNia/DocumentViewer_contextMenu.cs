@@ -426,7 +426,7 @@ namespace Torvolio.DalbeNia
                             viewMan.ViewVisibilities.ExcludedFoils.Add(foil);
                         }
                         viewMan.AdjustVisibility();
-                        viewMan.ViewMap.UpdateView(ViewUpdateReason.InvalidateView, (viewMan.ViewMap));
+                        viewMan.ViewMap.UpdateView(ViewUpdateReason.ObjectDataModified, (viewMan.ViewMap));
                     }
                 }
                 (story).Document.Insert((foil), (null), Document.UndoMode.CreateItem);

@@ -630,7 +630,7 @@ namespace FenviVan.MelvaTix.Tools
         public override Tool.Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
         {
             // Views are redrawn before the base handles the release.
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.Control);
             return base.OnMouseUp(sender, e, viewMap, contextMenu); 
         
         

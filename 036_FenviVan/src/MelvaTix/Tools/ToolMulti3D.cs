@@ -371,8 +371,8 @@ namespace FenviVan.MelvaTix.Tools
 
 		public virtual void ShowCursorInAllViews()
 		{
-			this.UpdateAllViews(ViewUpdateReason.ClearCursor);
-			this.UpdateAllViews(ViewUpdateReason.DrawCursor);
+			this.UpdateAllViews(ViewUpdateReason.Last);
+			this.UpdateAllViews(ViewUpdateReason.Current);
 		}
 
 		public virtual bool ChangeCursorStyle(Keys keyCode)

@@ -333,7 +333,7 @@ namespace Torvolio.CaltaRa
 				// Affected strip foundations are clipped against the point foundations of the
 				// story.
 				fl(args, affected, pointFoundations, false);
-				environment.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, null);
+				environment.Document.UpdateAllViews(ViewUpdateReason.GeometryChanged, null);
 				environment.Document.ViewManInsert(foundation, false);
 			}
 		}

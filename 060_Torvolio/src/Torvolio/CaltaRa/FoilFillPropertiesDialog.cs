@@ -886,7 +886,7 @@ namespace Torvolio.CaltaRa
     private void View2DControl_KeyUp(object sender, KeyEventArgs e)
     {
       ((ViewMapGeo)this.viewMap).ProcessDialogKey(e.KeyData);
-      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.InvalidateView, (IViewMap)this.viewMap);
+      ((ViewMapGeo)this.viewMap).UpdateView(ViewUpdateReason.A, (IViewMap)this.viewMap);
     }
 
     private void SelectionButton_Click(object sender, EventArgs e)

@@ -602,7 +602,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
         }
         public override void Menu_CancelClick(object sender, EventArgs e)
         {
-            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+            this.UpdateAllViews(ViewUpdateReason.ResetView);
             base.document.ToolStack.Pop(Result.Abort);
         }
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)

@@ -75,7 +75,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools {
                 // preview triangle may be degenerate.
                 this.triangle.p3 = GetSpatialPoint( 0.0 );
                 DrawTarget();
-                UpdateAllViews( ViewUpdateReason.InvalidateView );
+                UpdateAllViews( ViewUpdateReason.structureEdit );
             }
             return base.OnMouseMove( sender, e, viewMap );
         }

@@ -529,7 +529,7 @@ namespace DortaRo.Common.Tools
 
        public override Result OnMouseUp(object sender, MouseEventArgs e, IViewMapGeo viewMap, ContextMenu contextMenu)
        {
-          base.UpdateAllViews(ViewUpdateReason.DrawCursor);
+          base.UpdateAllViews(ViewUpdateReason.CursorPosition);
           return base.OnMouseUp(sender, e, viewMap, contextMenu);
        }
 

@@ -496,7 +496,7 @@ namespace DortaRo.Elements.BarTools {
 		/// ´Cancel the method/tool.
 		/// </summary>
 		public override void Menu_CancelClick(object sender, EventArgs e) {
-			UpdateAllViews(CyCore.ViewUpdateReason.InvalidateView);
+			UpdateAllViews(CyCore.ViewUpdateReason.Finish);
 			document.ToolStack.Pop(CyCore.Tools.Tool.Result.Abort);
 		}
 

@@ -66,7 +66,7 @@ namespace Torvolio.CaltaRa.Model
 				if (this.currentContour != value)
 				{	// Redraw level outline contour
 					this.currentContour = value;
-					this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+					this.UpdateAllViews(ViewUpdateReason.GeometryRemoved);
 					this.UpdateCursor();
 				}
 			}

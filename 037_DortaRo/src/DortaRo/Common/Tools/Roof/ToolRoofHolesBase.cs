@@ -454,7 +454,7 @@ namespace DortaRo.Common.Tools.Roof
 
     public override void Menu_CancelClick(object sender, EventArgs e)
     {
-      this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+      this.UpdateAllViews(ViewUpdateReason.tool);
       // Cancelling pops the tool with an error result, so the caller creates nothing.
       this.document.ToolStack.Pop(Result.Abort);
     }

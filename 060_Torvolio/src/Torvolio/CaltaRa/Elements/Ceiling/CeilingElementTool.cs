@@ -79,9 +79,9 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 		{
 			base.ToggleInputMode();
 
-			UpdateAllViews(ViewUpdateReason.InvalidateView);
+			UpdateAllViews(ViewUpdateReason.INVALIDATE_ALL);
 			UpdateCursor();
-			UpdateAllViews(ViewUpdateReason.InvalidateView);
+			UpdateAllViews(ViewUpdateReason.INSERT_CURRENT);
 		}
 
 		#region interface ITool
@@ -152,9 +152,9 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 
 			if (viewValid)
 			{
-				UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+				UpdateAllViews(ViewUpdateReason.TOGGLE_INPUT);
 				UpdateCursor();
-				UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+				UpdateAllViews(ViewUpdateReason.TOGGLE_INPUT);
 			}
 
 			return Result.GoOn;
@@ -204,7 +204,7 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 		{
 			if (updateViews)
 			{
-				UpdateAllViews(ViewUpdateReason.InvalidateView);
+				UpdateAllViews(ViewUpdateReason.INVALIDATE_ALL);
 			}
 
 			currentPoint.z = foil.WorkingPlane.PlanePoint.z +
@@ -215,7 +215,7 @@ namespace Torvolio.CaltaRa.Elements.Ceiling
 
 			if (updateViews)
 			{
-				UpdateAllViews(ViewUpdateReason.InvalidateView);
+				UpdateAllViews(ViewUpdateReason.INSERT_CURRENT);
 			}
 		}
 

@@ -498,9 +498,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 {
                     // The background is redrawn before the cursor is updated, and the overlay
                     // after it, so the new preview is drawn over a fresh background.
-                    this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+                    this.UpdateAllViews(ViewUpdateReason.eLayerBackground);
                     wpc.UpdateCursor();
-                    this.UpdateAllViews(ViewUpdateReason.DrawCursor);
+                    this.UpdateAllViews(ViewUpdateReason.eOverlay);
                 }
             }
             return Result.GoOn;

@@ -117,9 +117,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
       base.ToggleInputMode();
       // The cursor update is bracketed by Start and End so all views are refreshed once, after the
       // change.
-      UpdateAllViews(ViewUpdateReason.ClearCursor);
+      UpdateAllViews(ViewUpdateReason.Start);
       UpdateCursor(Application.ActiveViewMap as IViewMapGeo);
-      UpdateAllViews(ViewUpdateReason.DrawCursor);
+      UpdateAllViews(ViewUpdateReason.End);
     }
 
     public override Vector3 ToggleOffset

@@ -164,7 +164,7 @@ public class RoofElementToolConstraint : ToolConstraint
 				roofElement.OnParentChanged();
 			}
 			currentElement?.ConstructSolidGeometry();
-			tool.UpdateAllViews(ViewUpdateReason.InvalidateView);
+			tool.UpdateAllViews(ViewUpdateReason.Drawing);
 		}
 		return result2;
 	}

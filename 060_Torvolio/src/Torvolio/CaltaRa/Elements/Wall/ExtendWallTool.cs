@@ -134,7 +134,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             base.OnDeactivate(result);
 
             // update view
-            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+            this.UpdateAllViews(ViewUpdateReason.GeometryModified);
 
             // switch off show top view edges for all concerned walls
             this.ShowTopViewEdgesBla(false);
@@ -193,7 +193,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             if (this.wallDirection == null || !this.wallDirection.NearEqual(direction))
             {
                 this.wallDirection = direction;
-                this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+                this.UpdateAllViews(ViewUpdateReason.OrientationModified);
             }
 
             return Tool.Result.GoOn;
@@ -436,7 +436,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 }
             }
 
-            this.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            this.UpdateAllViews(ViewUpdateReason.OrientationModified);
         }
 
         /// <summary>
@@ -575,7 +575,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
         /// </summary>
         private void UpdateViewsAndCursor()
         {
-            this.UpdateAllViews(ViewUpdateReason.InvalidateView);
+            this.UpdateAllViews(ViewUpdateReason.GeometryModified);
 
             if (this.wall != null)
             {

@@ -320,7 +320,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
                 // The solid is rebuilt only when the side, mitres or width changed enough to alter
                 // the segments. This avoids rebuilding on every mouse move.
                 _element.ConstructSolidGeometry();
-                tool.UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+                tool.UpdateAllViews(ViewUpdateReason.PointDataChanged);
             }
             _insertionElementStatus.CopyValuesFrom(newInsertionElementStatus);
 

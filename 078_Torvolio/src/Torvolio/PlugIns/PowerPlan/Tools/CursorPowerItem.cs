@@ -258,7 +258,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 			}
 			try
 			{
-				Tool.Document.UpdateAllViews(ViewUpdateReason.InvalidateView, null);
+				Tool.Document.UpdateAllViews(ViewUpdateReason.BeforeAnything, null);
 				if (visuObject != null)
 				{
 					visuObject.TransformControl.RotateZ(deltaAngle);
@@ -356,7 +356,7 @@ namespace Torvolio.PlugIns.PowerPlan.Tools
 					}
 				}
 				list.Clear();
-				Tool.Document.UpdateAllViews(ViewUpdateReason.DrawCursor, null);
+				Tool.Document.UpdateAllViews(ViewUpdateReason.OnlyCursors, null);
 			}
 			catch (Exception e)
 			{

@@ -739,7 +739,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
             }
             foreach (IBaseObject item in roomPreview.Document.SelectedObjects)
             {
-                vm.UpdateView(ViewUpdateReason.ChangeInView, vm);
+                vm.UpdateView(ViewUpdateReason.ViewMapClipChanged, vm);
             }
         }
         private void roomPreview_KeyDown(object sender, KeyEventArgs e)
@@ -766,7 +766,7 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
         private void roomPreview_MouseWheel(object sender, MouseEventArgs e)
         {
             vm.OnMouseWheel(sender, e);
-            vm.UpdateView(ViewUpdateReason.ChangeInView, vm);
+            vm.UpdateView(ViewUpdateReason.ClipChanged, vm);
         }
         /// <summary>
         /// Builds the preview data for one room: the light floor, a darker outline of the inner
