@@ -251,7 +251,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
                 // View managers are switched off during the loop, and the returned state is kept
                 // so it can be restored afterwards.
-                bool views_enabled = doc.DisableAllViewMans(ViewManEnableToggleFlags.None);
+                bool views_enabled = doc.DisableAllViewMans(ViewManEnableToggleFlags.UpdateProcessLocation);
 
                 // Only the wall group selected in the wizard (CurrentIndex) is edited.
                 Wall.WallLayoutWizard.WallLayoutType type = new_wizard_data.WallLayoutTypes[new_wizard_data.CurrentIndex];                

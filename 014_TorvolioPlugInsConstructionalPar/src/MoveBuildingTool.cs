@@ -335,7 +335,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 			{
 				// View managers are switched off during the move and turned back on only if this
 				// call turned them off, even when the move throws.
-				bool active = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+				bool active = document.DisableAllViewMans(ViewManEnableToggleFlags.DisableComponentManager);
 				try
 				{
 				    int count = this.objects.Count;

@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
 				    return;
 
 				// View managers are turned back on only if this call turned them off.
-				bool active=document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+				bool active=document.DisableAllViewMans(ViewManEnableToggleFlags.DisableComponentManager);
                 try
                 {
                     // The angle is negated when passed on, and the cursor preview applies the same

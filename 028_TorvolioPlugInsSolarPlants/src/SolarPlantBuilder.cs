@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.SolarPlants
                 // View updates are suspended while the roof element is detached, gets the plant as
                 // a child and is attached again. The finally block turns them back on only if this
                 // call was the one that disabled them.
-                bool oldDisableAllViewMans = doc.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
+                bool oldDisableAllViewMans = doc.DisableAllViewMans(ViewManEnableToggleFlags.NoRendering);
                 try
                 {
                     doc.ViewManRemove(roofCrease.ParentRoofElement, false);

@@ -375,7 +375,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 psiDetail = PsiDetailElement.Find(cloned);
                 if (psiDetail != null)
                 {
-                    disabledViewMans = psiDetail.Document.DisableAllViewMans(ViewManEnableToggleFlags.Visualization);
+                    disabledViewMans = psiDetail.Document.DisableAllViewMans(ViewManEnableToggleFlags.Viewing);
                     psiDetail.RefreshProperties();
                     psiDetail.RemoveAllReferences();
                     view.Document.InsertExclusively(psiDetail, target, Document.UndoMode.None);

@@ -6,7 +6,7 @@ namespace Torvolio.CyCore
 	/// How view managers behave while disabled (Document.DisableAllViewMans).
 	/// </summary>
 	[Flags]
-	public enum ViewManEnableToggleFlags
+	public enum ViewManEnableToggleFlags : long
 	{
 		None = 0,
 		WaitCursor = 1 << 0,
@@ -34,5 +34,46 @@ namespace Torvolio.CyCore
 		Geometry = 1 << 19,
 		// named by the surface editor
 		NoRedraw = 1 << 20,
+		// named by the tools and elements of the parts
+		ALL = 1L << 21,
+		All3D = 1L << 22,
+		CheckIfEnabled = 1L << 23,
+		Command = 1L << 24,
+		Curturing = 1L << 25,
+		DisableComponentManager = 1L << 26,
+		DoEvents = 1L << 27,
+		Graphics = 1L << 28,
+		Highlighting = 1L << 29,
+		Interface = 1L << 30,
+		KeepViewManFromErasing = 1L << 31,
+		Live = 1L << 32,
+		Marker = 1L << 33,
+		ModelSpace = 1L << 34,
+		NoRendering = 1L << 35,
+		Options = 1L << 36,
+		ProcessInvalidate = 1L << 37,
+		RENDER_VIEWMAN = 1L << 38,
+		Redraw = 1L << 39,
+		SkipWriteLocked = 1L << 40,
+		SnapPoints = 1L << 41,
+		ThreeD = 1L << 42,
+		ToggleLevelViewMans = 1L << 43,
+		ToolPreviewObjects = 1L << 44,
+		UPDATE_VIEWS = 1L << 45,
+		UpdateProcessLocation = 1L << 46,
+		UserInterface = 1L << 47,
+		ViewManEnableClientNotification = 1L << 48,
+		ViewManEnableSceneNotification = 1L << 49,
+		Viewing = 1L << 50,
+		Visu = 1L << 51,
+		updateMask = 1L << 52,
+		// the same as another member, as a first-commit file shows:
+		/// <summary>014 Wall/ExtendWallTool.cs HighlightWalls disables with External where its twin 060 CaltaRa/Elements/Wall/ExtendWallTool.cs (ShowTopViewEdgesBla) names Insert.</summary>
+		External = Insert,
+		/// <summary>060 CaltaRa/Elements/BaseSurfaceArea.cs OnUpdateOpenings; its twin 060 Brivelin/CyAEC/Elements/BaseSurfaceArea.cs names Visualization.</summary>
+		NonSnapInformationViewMans = Visualization,
+		/// <summary>021 Torvolio/PlugIns/Quantities/QuantitiesViewer.cs passes Long | Short where its twin 021 Brivelin/PlugIns/Quantities/QuantitiesViewer.cs passes All.</summary>
+		Long = All,
+		Short = All,
 	}
 }

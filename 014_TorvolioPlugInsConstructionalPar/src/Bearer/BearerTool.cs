@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
     {
       // Redraw is switched off during the insert and switched back on in finally only if this call
       // turned it off.
-      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Update);
+      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Redraw);
       try
       {
         Vector2 vector = new Vector2(StartPoint);

@@ -361,7 +361,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             BStory newStory = null;
             // Level view managers are switched off during the copy; they are switched back on in
             // finally only if this call disabled them.
-            bool result = settings.TargetDoc.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool result = settings.TargetDoc.DisableAllViewMans(ViewManEnableToggleFlags.ToggleLevelViewMans);
 
             document = settings.TargetDoc; 
             try

@@ -71,7 +71,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
 
             // View updates are switched off during the insert and switched back on in finally, but
             // only if this call was the one that disabled them.
-            bool viewManState = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool viewManState = document.DisableAllViewMans(ViewManEnableToggleFlags.Curturing);
             try
             {
                 currentPoint = currentPoint + this.ToggleOffset;

@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     {
       // View updates are paused during insertion and turned back on only if this call was the one
       // that turned them off.
-      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.UserInterface);
       try
       {
         Poly2 polyData = new Poly2(this.Poly, AxisType.XY);

@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
 
     private void InsertFoundation()
     {
-      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+      bool manEnableToggleFlags = this.document.DisableAllViewMans(ViewManEnableToggleFlags.UserInterface);
       try
       {
         Poly2 polyData = new Poly2();

@@ -92,7 +92,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     {
       // View updates are switched off while the element is built and inserted, and the finally
       // block switches them back on only if this call turned them off.
-      bool viewsDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Update);
+      bool viewsDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.UPDATE_VIEWS);
 
       try
       {

@@ -257,7 +257,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 
             // View updates are suspended while the wall and its children change, and are
             // re-enabled in finally only if this call actually disabled them.
-            bool changed = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool changed = document.DisableAllViewMans(ViewManEnableToggleFlags.SkipWriteLocked);
             try
             {
                 document.DocUndoManager.OpenEntry(UndoManager.UndoType.Changed, undoText);

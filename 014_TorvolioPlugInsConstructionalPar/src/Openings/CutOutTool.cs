@@ -170,7 +170,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             }
             // View managers are disabled during insertion. They are re-enabled only if this call
             // disabled them.
-            bool scriptMode = this.document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool scriptMode = this.document.DisableAllViewMans(ViewManEnableToggleFlags.Options);
             try
             {
                 // A clone is inserted so the template stays in use as the cursor for further

@@ -222,7 +222,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
             // View managers are switched off during insertion and, in the finally block, switched
             // back on only if this call switched them off.
-            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Interface);
 
             try          
             {

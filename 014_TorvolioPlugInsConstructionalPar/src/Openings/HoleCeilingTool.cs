@@ -107,7 +107,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 return Result.Done;
             }
 
-            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Interface);
 
             try
             {

@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		{
 			// View updates are paused during insertion and resumed in finally only if this call
 			// paused them.
-			bool viewManich = doc.DisableAllViewMans(ViewManEnableToggleFlags.None | ViewManEnableToggleFlags.None);
+			bool viewManich = doc.DisableAllViewMans(ViewManEnableToggleFlags.None | ViewManEnableToggleFlags.KeepViewManFromErasing);
 			try
 			{
 				Vector3 normal = RefNormal(holeType, insertionParent, viewPlane);

@@ -184,7 +184,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			{
 				return Tool.Result.Done;
 			}
-			bool viewManich = document.DisableAllViewMans(ViewManEnableToggleFlags.None | ViewManEnableToggleFlags.None);
+			bool viewManich = document.DisableAllViewMans(ViewManEnableToggleFlags.None | ViewManEnableToggleFlags.KeepViewManFromErasing);
 			try
 			{
 				// A clone is inserted so the cursor object stays reusable for the next hole.

@@ -283,7 +283,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // View updates are suspended while the window is inserted; they are re-enabled in the
             // finally block only if this call reported that it disabled them, so a caller that had
             // already disabled them keeps that state.
-            bool b = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
+            bool b = document.DisableAllViewMans(ViewManEnableToggleFlags.updateMask);
 
             try
             {

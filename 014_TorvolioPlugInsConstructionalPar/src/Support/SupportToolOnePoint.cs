@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			base.TransferPoint( point );
 
 			// make sure ViewPlan marks will not be shown in ViewProp while tool is active
-			bool viewManagerMarkersTemporarilyDisabled = document.DisableAllViewMans( ViewManEnableToggleFlags.None );
+			bool viewManagerMarkersTemporarilyDisabled = document.DisableAllViewMans( ViewManEnableToggleFlags.Marker );
 
 			try
 			{

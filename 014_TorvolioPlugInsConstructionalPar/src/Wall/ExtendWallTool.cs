@@ -295,7 +295,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (wallPoint2 == null)
                 return;
 
-            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.External);
 
             try
             {
@@ -358,7 +358,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void HighlightWalls(bool state)
         {
-            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.External);
             try
             {
                 foreach (BaseWall baseWall in allWalls)

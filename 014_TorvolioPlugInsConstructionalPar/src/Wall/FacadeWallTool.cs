@@ -61,7 +61,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             FacadeWall wall = null;
             // Model space views are disabled during insertion and re-enabled in the finally block
             // only if this call disabled them, so an outer caller's disabled state is left alone.
-            bool modelSpaceHidden = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool modelSpaceHidden = document.DisableAllViewMans(ViewManEnableToggleFlags.ModelSpace);
             try
             {
                 double z = StartPoint.z;

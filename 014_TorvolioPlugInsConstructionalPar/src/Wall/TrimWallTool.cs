@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                     // View managers are turned off during the edit so the views do not redraw a
                     // half-moved wall. They are turned back on in the finally block, but only if
                     // this call was the one that turned them off.
-                    bool viewManEnableToggle = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
+                    bool viewManEnableToggle = document.DisableAllViewMans(ViewManEnableToggleFlags.ALL);
                     try
                     {
                         Vector2 checker = new Vector2(wallToTrim.CenterLine.p1);

@@ -514,7 +514,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		protected virtual void CreateWallAndInsert(Vector3 point)
 		{
 			BaseWall baseWall = null;
-			bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+			bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.RENDER_VIEWMAN);
 			try
 			{
 				double z = StartPoint.z;

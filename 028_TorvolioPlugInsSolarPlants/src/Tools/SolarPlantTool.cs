@@ -547,7 +547,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
 
       // Invalidation is held back during insertion; it is re-enabled only if this call turned it
       // off.
-      bool modified = document.DisableAllViewMans(ViewManEnableToggleFlags.Insert);
+      bool modified = document.DisableAllViewMans(ViewManEnableToggleFlags.ProcessInvalidate);
 
       try
       {

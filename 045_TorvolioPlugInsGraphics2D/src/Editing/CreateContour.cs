@@ -631,7 +631,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			collSegments.Add (srcObject);
 
             // Supress refreshing (#16401).
-            bool refreshed = document.DisableAllViewMans(ViewManEnableToggleFlags.Visualization | ViewManEnableToggleFlags.Tools);
+            bool refreshed = document.DisableAllViewMans(ViewManEnableToggleFlags.Graphics | ViewManEnableToggleFlags.Command);
 			try
 			{
                 string toolText = ResourceHelper.GetString("strToolCreateContour");

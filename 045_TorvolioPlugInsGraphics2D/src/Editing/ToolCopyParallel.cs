@@ -236,8 +236,8 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
         return;
       }
 
-      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools |
-                                              ViewManEnableToggleFlags.Visualization);
+      bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.ToolPreviewObjects |
+                                              ViewManEnableToggleFlags.Highlighting);
 
       try
       {

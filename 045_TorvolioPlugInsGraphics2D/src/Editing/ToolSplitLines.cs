@@ -391,7 +391,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			if(resultingList.Count == 0)
 				return;
 
-			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.Geometric);
+			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.SnapPoints);
 			try
 			{
 				BaseLine line = sourceObj as BaseLine;

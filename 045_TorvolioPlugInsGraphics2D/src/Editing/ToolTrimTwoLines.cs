@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 			// Views are disabled during the edit so tools and snap points are not rebuilt for each
 			// intermediate change; they are re-enabled only if this call disabled them.
-			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.Geometric);
+			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.SnapPoints);
 			try
 			{
 				BaseLine line = sourceObj as BaseLine;

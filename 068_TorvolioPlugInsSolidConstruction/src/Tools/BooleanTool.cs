@@ -188,7 +188,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
                 return false;
 
             // Lock all views during the operation
-            var documentLocked = document.DisableAllViewMans(ViewManEnableToggleFlags.All);
+            var documentLocked = document.DisableAllViewMans(ViewManEnableToggleFlags.Live);
 
             try
             {

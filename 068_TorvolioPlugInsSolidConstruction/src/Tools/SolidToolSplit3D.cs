@@ -68,8 +68,8 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
       // Ansichtenaktualisierung verhindern.
       bool bMustEnable = doc.DisableAllViewMans (
-        Torvolio.CyCore.ViewManEnableToggleFlags.Update |
-        Torvolio.CyCore.ViewManEnableToggleFlags.Visualization);
+        Torvolio.CyCore.ViewManEnableToggleFlags.ViewManEnableClientNotification |
+        Torvolio.CyCore.ViewManEnableToggleFlags.ViewManEnableSceneNotification);
 
       try
       {

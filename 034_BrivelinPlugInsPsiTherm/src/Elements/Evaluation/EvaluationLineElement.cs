@@ -1817,7 +1817,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 				// View updates are paused while all lines are resampled and reinserted, and
 				// resumed in finally only if this call paused them.
-				doEnabling							= document.DisableAllViewMans(ViewManEnableToggleFlags.FlagViewMan3DAllRedrawing);
+				doEnabling							= document.DisableAllViewMans(ViewManEnableToggleFlags.ThreeD);
 
 				PsiDetailElement owner				= PsiDetailElement.Find(objects);
 

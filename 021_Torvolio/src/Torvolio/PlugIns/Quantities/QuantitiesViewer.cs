@@ -350,7 +350,7 @@ namespace Torvolio.PlugIns.Quantities
         {
           // All view managers are disabled while the properties change and re-enabled in finally,
           // but only when this call did the disabling, so nested disabling is left untouched.
-          bool visViewManDisable = document.DisableAllViewMans(ViewManEnableToggleFlags.WaitCursor|ViewManEnableToggleFlags.AccumulateUpdates);
+          bool visViewManDisable = document.DisableAllViewMans(ViewManEnableToggleFlags.Long|ViewManEnableToggleFlags.Short);
           try
           {
             // The visualizer is taken out of its view manager before its properties change and
@@ -376,7 +376,7 @@ namespace Torvolio.PlugIns.Quantities
       else
       {
         // This branch uses document without a null check, unlike the branch above.
-        bool disbl2 = document.DisableAllViewMans(ViewManEnableToggleFlags.WaitCursor | ViewManEnableToggleFlags.AccumulateUpdates);
+        bool disbl2 = document.DisableAllViewMans(ViewManEnableToggleFlags.Long | ViewManEnableToggleFlags.Short);
         try
         {
           // Das gezeichnete Visualisierungs-Objekt holen...

@@ -93,7 +93,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     static public void CutObjects(Tool theTool, BeamTrimCutProperties properties)
     {
       // disable ViewMans to protect them for invalid Selels.
-      bool change = theTool.Document.DisableAllViewMans(ViewManEnableToggleFlags.WaitCursor);
+      bool change = theTool.Document.DisableAllViewMans(ViewManEnableToggleFlags.DoEvents);
 
       // Errors are logged, not rethrown, so a failed cut leaves the tool running.
       try

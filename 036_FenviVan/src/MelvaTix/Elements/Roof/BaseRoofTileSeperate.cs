@@ -465,7 +465,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     {
                         // The 3D views are switched off during the bulk update; the finally block
                         // turns them back on only when this call switched them off.
-                        disable = doc.DisableAllViewMans(ViewManEnableToggleFlags.FlagViewMan3DAllRedrawing);
+                        disable = doc.DisableAllViewMans(ViewManEnableToggleFlags.All3D);
 
                         BaseRoofShape roofShape = surface.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
                         if (roofShape == null)

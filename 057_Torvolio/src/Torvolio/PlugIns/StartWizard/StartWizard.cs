@@ -693,7 +693,7 @@ namespace Torvolio.PlugIns.StartWizard
                 // The returned flag records whether view managers were enabled, so they are only
                 // re-enabled below if this call disabled them.
                 bool isViewManDisabled = doc.DisableAllViewMans(
-                   ViewManEnableToggleFlags.None);
+                   ViewManEnableToggleFlags.CheckIfEnabled);
 
                 // first story
 

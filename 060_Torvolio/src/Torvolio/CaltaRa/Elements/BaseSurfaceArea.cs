@@ -1149,7 +1149,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             if (!base.IsGroupObject)
             {
-                bool flag = this.objectDocument.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+                bool flag = this.objectDocument.DisableAllViewMans(ViewManEnableToggleFlags.NonSnapInformationViewMans);
                 try
                 {
                     this.objectDocument.ViewManRemove(this, false);

@@ -1104,7 +1104,7 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     /// <param name="e">Events args</param>
     private void ChangeWallDir_Click(object sender, EventArgs e)
     {
-        bool res = Document.DisableAllViewMans(ViewManEnableToggleFlags.Visualization);
+        bool res = Document.DisableAllViewMans(ViewManEnableToggleFlags.Visu);
         try
         {
             // The wall is mirrored about its own midpoint along its direction, which swaps start
