@@ -39,17 +39,19 @@ namespace Torvolio.ZenlaFen
       switch (menuEntry.Category)
       {
         case MenuCategories.File:
+        case MenuCategories.Desk3D:
+        case MenuCategories.FileImport:
           RegisterMenuEntry(menuEntry, ref fileMenuEntries);
           if (this.mainToolbar.Tools["FileMenu"] is PopupMenuTool p)
           { 
-            if (menuEntry.SubCategory == SubMenuCategories.FileNew || menuEntry.SubCategory == SubMenuCategories.ToolsPlugIns)
+            if (menuEntry.SubCategory == SubMenuCategories.FileNew || menuEntry.SubCategory == SubMenuCategories.FileUserPlugIns || menuEntry.SubCategory == SubMenuCategories.Planwork)
             {
               p_popupMenu         = p;
               // Count includes sub-entry keys, so the group separator goes on the first
               // registration only if it added exactly one key.
               p_addFirstInGroup   = fileMenuEntries.Count == 1;
             }
-            else if (menuEntry.SubCategory == SubMenuCategories.FileImport)
+            else if (menuEntry.SubCategory == SubMenuCategories.FileImport || menuEntry.SubCategory == SubMenuCategories.Import || menuEntry.SubCategory == SubMenuCategories.FileImport_Plans)
             {
               if (p.Tools["FileImport"] is PopupMenuTool pi)
               {
@@ -63,12 +65,12 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref viewMenuEntries);
           if (this.mainToolbar.Tools["ViewMenu"] is PopupMenuTool pv)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.ViewForms || menuEntry.SubCategory == SubMenuCategories.ViewOther)
+            if (menuEntry.SubCategory == SubMenuCategories.View || menuEntry.SubCategory == SubMenuCategories.ViewOther || menuEntry.SubCategory == SubMenuCategories.Views || menuEntry.SubCategory == SubMenuCategories.ViewWindows)
             {
               p_popupMenu       = pv;
               p_addFirstInGroup = viewMenuEntries.Count == 1;
             }
-            else if (menuEntry.SubCategory == SubMenuCategories.ViewOptions)
+            else if (menuEntry.SubCategory == SubMenuCategories.ViewSettings)
             {
               p_popupMenu         = pv;
               p_addFirstInGroup   = false;  // is global...
@@ -85,7 +87,7 @@ namespace Torvolio.ZenlaFen
           RegisterMenuEntry(menuEntry, ref settingsMenuEntries);
           if (this.mainToolbar.Tools["Settings"] is PopupMenuTool ps)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.Settings || menuEntry.SubCategory == SubMenuCategories.ConfigPlugIn)
+            if (menuEntry.SubCategory == SubMenuCategories.Settings || menuEntry.SubCategory == SubMenuCategories.SettingsUserPlugIns)
             {
               p_popupMenu       = ps;
               p_addFirstInGroup = settingsMenuEntries.Count == 1;
@@ -93,51 +95,61 @@ namespace Torvolio.ZenlaFen
           }
         break;
         case MenuCategories.Output:
+        case MenuCategories.Project_Tools:
+        case MenuCategories.FileExport:
           RegisterMenuEntry(menuEntry, ref outputMenuEntries);
           if (this.mainToolbar.Tools["OutputMenu"] is PopupMenuTool pm)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.OutputLists ||
-                menuEntry.SubCategory == SubMenuCategories.OutputRoombook ||
-                menuEntry.SubCategory == SubMenuCategories.OutputReports)
+            if (menuEntry.SubCategory == SubMenuCategories.OutputToPrint || menuEntry.SubCategory == SubMenuCategories.ResultsColored ||
+                menuEntry.SubCategory == SubMenuCategories.OutputListDataToPrint || menuEntry.SubCategory == SubMenuCategories.Project_Reports ||
+                menuEntry.SubCategory == SubMenuCategories.Output)
             {
               if (pm.Tools["Reports"] is PopupMenuTool pmr)
               {
-                if (menuEntry.SubCategory == SubMenuCategories.OutputReports)
+                if (menuEntry.SubCategory == SubMenuCategories.Output)
                   p_popupMenu = pmr;
-                else if (menuEntry.SubCategory == SubMenuCategories.OutputLists)
+                else if (menuEntry.SubCategory == SubMenuCategories.OutputToPrint || menuEntry.SubCategory == SubMenuCategories.ResultsColored)
                   p_popupMenu = pmr.Tools["Lists"] as PopupMenuTool;
-                else if (menuEntry.SubCategory == SubMenuCategories.OutputRoombook)
+                else if (menuEntry.SubCategory == SubMenuCategories.OutputListDataToPrint || menuEntry.SubCategory == SubMenuCategories.Project_Reports)
                   p_popupMenu = pmr.Tools["Roombook"] as PopupMenuTool;
 
                 pmr.SharedProps.Enabled = true;
               }
             }
-            else if (menuEntry.SubCategory == SubMenuCategories.Output2DFormats)
+            else if (menuEntry.SubCategory == SubMenuCategories.Output2D2Img)
               p_popupMenu = pm.Tools["2DFormats"] as PopupMenuTool;
 
-            else if (menuEntry.SubCategory == SubMenuCategories.Output3DOutput)
+            else if (menuEntry.SubCategory == SubMenuCategories.Output3D || menuEntry.SubCategory == SubMenuCategories.FileExportStandard)
               p_popupMenu = pm.Tools["3DOutput"] as PopupMenuTool;
 
-            else if (menuEntry.SubCategory == SubMenuCategories.OutputBatch)
+            else if (menuEntry.SubCategory == SubMenuCategories.OutputGCode)
               p_popupMenu = pm.Tools["BatchOutput"] as PopupMenuTool;
 
-            else if (menuEntry.SubCategory == SubMenuCategories.OutputCNC)
+            else if (menuEntry.SubCategory == SubMenuCategories.Mach)
               p_popupMenu = pm.Tools["CNC"] as PopupMenuTool;
           }
         break;
         case MenuCategories.Tools:
         case MenuCategories.PlugIns:
+        case MenuCategories.Applications:
+        case MenuCategories.AppOptionsAuditEpwPlugIns:
           RegisterMenuEntry(menuEntry, ref toolsMenuEntries);
-          if (menuEntry.SubCategory == SubMenuCategories.ToolsPlugIns && this.mainToolbar.Tools["ToolsMenu"] is PopupMenuTool pt)
+          if ((menuEntry.SubCategory == SubMenuCategories.ToolsPlugIns || menuEntry.SubCategory == SubMenuCategories.Isometrics || menuEntry.SubCategory == SubMenuCategories.ToolsUserPlugIns || menuEntry.SubCategory == SubMenuCategories.CustomPlugInApp
+              || menuEntry.SubCategory == SubMenuCategories.AppPlugIns || menuEntry.SubCategory == SubMenuCategories.BuildingPlanning) && this.mainToolbar.Tools["ToolsMenu"] is PopupMenuTool pt)
             p_popupMenu = pt.Tools["PlugIns"] as PopupMenuTool;
         break;
         // the window's Help menu is its information menu: plug-in help and web links go there
         case MenuCategories.Help:
         case MenuCategories.Information:
+        case MenuCategories.User_Plugins:
+        case MenuCategories.PlugIn:
+        case MenuCategories.HelpInformation:
+        case MenuCategories.Navigate:
           RegisterMenuEntry(menuEntry, ref helpMenuEntries);
           if (this.mainToolbar.Tools["HelpMenu"] is PopupMenuTool ph)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.Help || menuEntry.SubCategory == SubMenuCategories.HelpPlugIn || menuEntry.SubCategory == SubMenuCategories.InfoWebLinks)
+            if (menuEntry.SubCategory == SubMenuCategories.Help || menuEntry.SubCategory == SubMenuCategories.HelpPlugIn || menuEntry.SubCategory == SubMenuCategories.InfoWebLinks || menuEntry.SubCategory == SubMenuCategories.User_Pulgins || menuEntry.SubCategory == SubMenuCategories.All
+                || menuEntry.SubCategory == SubMenuCategories.PlugIn || menuEntry.SubCategory == SubMenuCategories.HelpPlugin || menuEntry.SubCategory == SubMenuCategories.Help_Plugins)
             {
               p_popupMenu       = ph;
               p_addFirstInGroup = helpMenuEntries.Count == 1;
@@ -242,9 +254,9 @@ namespace Torvolio.ZenlaFen
             p_popupMenu.Tools.AddTool(menuEntry.Key);
 
           // and to toolbar?
-          if (menuEntry.SubCategory == SubMenuCategories.ViewOptions)
+          if (menuEntry.SubCategory == SubMenuCategories.ViewSettings)
           {
-            if (menuEntry.SubCategory == SubMenuCategories.ViewOptions)
+            if (menuEntry.SubCategory == SubMenuCategories.ViewSettings)
             {
               PopupMenuTool pms = this.toolbarsManager.Tools["UserInterface"] as PopupMenuTool;
               pms.Tools.Add(p_menuTool);

@@ -198,7 +198,7 @@ namespace Torvolio.PlugIns.SolarPlants
             }
 
             PlugInMenuEntry configMenu = new PlugInMenuEntry(this, Strings.mnuViewSolarWidget, MenuCategories.View,
-                SubMenuCategories.ViewOther, SolarView_Click)
+                SubMenuCategories.Views, SolarView_Click)
             {
                 IsCheckable = true,
                 Activate = MenuEntryActivation.Active

@@ -344,7 +344,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseDormerShape), BaseDormer.WallSubType(WallLocation.Left), false));
 			plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseDormerShape), BaseDormer.WallSubType(WallLocation.Right), false));
 			BaseProperties.AddingDialogPages += RoofConstruction.Properties_AddingDialogPages;
-			PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("menuTimberList"), MenuCategories.Output, SubMenuCategories.OutputLists, new MenuEntryEventHandler(this.OnTimberListClick), -1, null)
+			PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("menuTimberList"), MenuCategories.Output, SubMenuCategories.ResultsColored, new MenuEntryEventHandler(this.OnTimberListClick), -1, null)
 			{
 				Activate = MenuEntryActivation.Active
 			};

@@ -102,8 +102,8 @@ namespace Torvolio.PlugIns.AshWeb
 				var menuText = AshInet2Api64.ainet_GetMenuItemsText(AshInet2Api64.AinetMenuType.Settings, i);
 
 				var plugInMenuEntry = new PlugInMenuEntry(this, Marshal.PtrToStringUni(menuText),
-					MenuCategories.Information,
-					SubMenuCategories.InfoWebLinks,
+					MenuCategories.Navigate,
+					SubMenuCategories.All,
 					OnMenuEntryMenuWeb);
 				// The text is copied into a managed string first, and only then is the native
 				// buffer released.

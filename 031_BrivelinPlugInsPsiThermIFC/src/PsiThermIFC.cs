@@ -138,7 +138,7 @@ namespace Brivelin.PlugIns.PsiThermIFC
 
             #region Fügt einen Menüeintrag hinzu
             PlugInMenuEntry peg = new PlugInMenuEntry(this, LocalizedTexts.IfcMenuEntry,
-                                                      MenuCategories.Tools, SubMenuCategories.ToolsPlugIns, menuClick);
+                                                      MenuCategories.Tools, SubMenuCategories.Isometrics, menuClick);
             // default(MenuEntryActivation) leaves activation at the enum's zero value.
             peg.Activate = default(MenuEntryActivation);
             plugInHost.MenuAddEntry(peg);

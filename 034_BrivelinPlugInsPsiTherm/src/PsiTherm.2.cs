@@ -173,7 +173,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				// The entry goes into Tools > user plug-ins and calls OnInsertCategory.
 				PlugInMenuEntry menuDox = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuText"),
-					MenuCategories.Tools, SubMenuCategories.ToolsPlugIns,
+					MenuCategories.Tools, SubMenuCategories.ToolsUserPlugIns,
 					new MenuEntryEventHandler(this.OnInsertCategory));
 				plugInHost.MenuAddEntry(menuDox);
 
@@ -945,25 +945,25 @@ namespace Brivelin.PlugIns.PsiTherm
 				//define category specific menu --------
 				PlugInMenuEntry menuDxxTools4 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermSettings")//Settings
-                    , MenuCategories.Settings, SubMenuCategories.ConfigPlugIn,
+                    , MenuCategories.Settings, SubMenuCategories.SettingsUserPlugIns,
 					new MenuEntryEventHandler(this.OnSettingsCategory));
 				_plugInHost.MenuAddEntry(menuDxxTools4);
 
 				PlugInMenuEntry menuDxxTools1 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermUtilitie")
-                    ,MenuCategories.File, SubMenuCategories.ToolsPlugIns,
+                    ,MenuCategories.File, SubMenuCategories.FileUserPlugIns,
 					new MenuEntryEventHandler(this.OnOpenPSIModuleFile));
 				_plugInHost.MenuAddEntry(menuDxxTools1);
 
 				PlugInMenuEntry menuDxxTools2 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermImportBB2")
-                    , MenuCategories.File, SubMenuCategories.ToolsPlugIns,
+                    , MenuCategories.File, SubMenuCategories.FileUserPlugIns,
 					new MenuEntryEventHandler(this.OnOpenBB2Model));
 				_plugInHost.MenuAddEntry(menuDxxTools2);
 
 				PlugInMenuEntry menuDxxTools3 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermGenerateModule")
-                    , MenuCategories.File, SubMenuCategories.ToolsPlugIns,
+                    , MenuCategories.File, SubMenuCategories.FileUserPlugIns,
 					new MenuEntryEventHandler(this.OnOpenPsiBBReportFactory));
 				_plugInHost.MenuAddEntry(menuDxxTools3);
 
@@ -971,13 +971,13 @@ namespace Brivelin.PlugIns.PsiTherm
 				// View > Windows, each entry calling the same handler.
 				PlugInMenuEntry _menuDxBar = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermGenerateModule"), 
-					MenuCategories.View, SubMenuCategories.ViewForms,
+					MenuCategories.View, SubMenuCategories.ViewWindows,
 					new MenuEntryEventHandler(this.OnOpenPsiBBReportFactory));
 				_plugInHost.MenuAddEntry(_menuDxBar);
 
 				PlugInMenuEntry _menuDxBar2 = new PlugInMenuEntry(this,
 					ResourceHelper.GetString("strMenuTextPSIThermImportBB2"), 
-					MenuCategories.View, SubMenuCategories.ViewForms,
+					MenuCategories.View, SubMenuCategories.ViewWindows,
 					new MenuEntryEventHandler(this.OnOpenBB2Model));
 				_plugInHost.MenuAddEntry(_menuDxBar2);
 

@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.DxfImport
                 throw new InvalidHostAppException();
 
             PlugInMenuEntry menu1 = new PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"),
-                    MenuCategories.File, SubMenuCategories.FileImport,
+                    MenuCategories.File, SubMenuCategories.Import,
                     OnImportMenu, 0, null)
             {
                 Activate = MenuEntryActivation.Active
@@ -86,7 +86,7 @@ namespace Torvolio.PlugIns.DxfImport
             if (helpFilePath != null)
             {
                 PlugInMenuEntry menu2 = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"),
-                        MenuCategories.Help, SubMenuCategories.HelpPlugIn,
+                        MenuCategories.PlugIn, SubMenuCategories.PlugIn,
                         OnHelpMenu, 1, null);
                 plugInHost.MenuAddEntry(menu2);
             }

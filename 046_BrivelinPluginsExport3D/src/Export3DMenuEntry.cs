@@ -45,8 +45,8 @@ namespace Brivelin.Plugins.Export3D
             // The menu text is the file type description, and the entry is placed in the 3D output
             // submenu of the output menu. Registration happens inside the constructor, so creating an
             // entry always adds a menu item.
-            PlugInMenuEntry menuEntry = new PlugInMenuEntry(plugIn, desc.Description, MenuCategories.Output,
-                SubMenuCategories.Output3DOutput, new MenuEntryEventHandler(OnMenuEntryClick));
+            PlugInMenuEntry menuEntry = new PlugInMenuEntry(plugIn, desc.Description, MenuCategories.FileExport,
+                SubMenuCategories.FileExportStandard, new MenuEntryEventHandler(OnMenuEntryClick));
             plugInHost.MenuAddEntry(menuEntry);
         }
 

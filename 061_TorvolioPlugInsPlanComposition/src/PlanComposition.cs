@@ -210,8 +210,8 @@ namespace Torvolio.PlugIns.PlanComposition
 			{
                 // The help menu entry, and the registration of the internal object types below,
                 // happen only when a help file path is returned; with a null path neither is done.
-                PlugInMenuEntry ttMenu = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"),MenuCategories.PlugIns,
-					SubMenuCategories.ToolsPlugIns,new MenuEntryEventHandler(this.OnHelp),-1,null);
+                PlugInMenuEntry ttMenu = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"),MenuCategories.Applications,
+					SubMenuCategories.CustomPlugInApp,new MenuEntryEventHandler(this.OnHelp),-1,null);
 
                 plugInHost.MenuAddEntry((object)ttMenu);
                 //============

@@ -74,14 +74,14 @@ namespace Brivelin.PlugIns.PdfConverter
       PdfConverter.ArconosDir = Path.Combine(GlobalConfig.AppPlugInPath, "arconos");
 
       // add menu entry
-      PlugInMenuEntry mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), MenuCategories.File, SubMenuCategories.FileImport, new MenuEntryEventHandler(OnImportMenuEntryClick));
+      PlugInMenuEntry mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("mnuFileImport"), MenuCategories.FileImport, SubMenuCategories.FileImport_Plans, new MenuEntryEventHandler(OnImportMenuEntryClick));
       plugInHost.MenuAddEntry(mnuEntry);
 
       myHelpFile = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
       // The help entry is added only when the host finds the help file.
       if (myHelpFile != null)
       {
-        mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.HelpPlugIn, new MenuEntryEventHandler(OnHelpMenuEntryClick));
+        mnuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("strPlugInName"), MenuCategories.Help, SubMenuCategories.Help_Plugins, new MenuEntryEventHandler(OnHelpMenuEntryClick));
         plugInHost.MenuAddEntry(mnuEntry);
       }
     }

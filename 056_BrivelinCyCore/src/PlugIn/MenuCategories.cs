@@ -20,5 +20,16 @@ namespace Torvolio.CyCore.PlugIn
 		Help,
 		// named by the surface editor
 		Reports,
+		// named by the plug-ins
+		Project_Tools,
+		User_Plugins,
+		Navigate,
+		PlugIn,
+		FileExport,
+		Desk3D,
+		Applications,
+		AppOptionsAuditEpwPlugIns,
+		HelpInformation,
+		FileImport,
 	}
 }

@@ -38,5 +38,37 @@ namespace Torvolio.CyCore.PlugIn
 		PlugInAbout,
 		// named by the surface editor
 		Reports_PlugInReports,
+		// named by the plug-ins
+		Project_Reports,
+		User_Pulgins,
+		Views,
+		ResultsColored,
+		All,
+		Isometrics,
+		ToolsUserPlugIns,
+		SettingsUserPlugIns,
+		FileUserPlugIns,
+		ViewWindows,
+		Import,
+		PlugIn,
+		FileExportStandard,
+		Planwork,
+		CustomPlugInApp,
+		AppPlugIns,
+		HelpPlugin,
+		FileImport_Plans,
+		Help_Plugins,
+		BuildingPlanning,
+		// the same as another member: the window's placing of plug-in entries, 003 MDIParent.3.cs, names these where
+		// its twin 075 MdiParent.Methods.cs names the members they stand for, menu for menu
+		View = ViewForms,
+		ViewSettings = ViewOptions,
+		Output = OutputReports,
+		OutputToPrint = OutputLists,
+		OutputListDataToPrint = OutputRoombook,
+		Output2D2Img = Output2DFormats,
+		Output3D = Output3DOutput,
+		OutputGCode = OutputBatch,
+		Mach = OutputCNC,
 	}
 }

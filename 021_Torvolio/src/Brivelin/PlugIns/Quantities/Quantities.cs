@@ -85,10 +85,10 @@ namespace Torvolio.PlugIns.Quantities
 			ToolboxItemData tabData = new ToolboxItemData(m_Viewer, ResourceHelper.GetString("strTabName"), ResourceHelper.LoadBitmap("imgTab"));
 			CyCore.Application.MDIParent.AddToolboxItem(tabData);
 
-			PlugInMenuEntry roomBookEntryWoflV = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookWoFlV"), MenuCategories.Output, SubMenuCategories.OutputRoombook, new MenuEntryEventHandler(ExportRoomBookWoflV));
+			PlugInMenuEntry roomBookEntryWoflV = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookWoFlV"), MenuCategories.Project_Tools, SubMenuCategories.Project_Reports, new MenuEntryEventHandler(ExportRoomBookWoflV));
 			plugInHost.MenuAddEntry(roomBookEntryWoflV);
 
-			PlugInMenuEntry roomBookEntryDIN277 = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookDIN277"), MenuCategories.Output, SubMenuCategories.OutputRoombook, new MenuEntryEventHandler(ExportRoomBookDIN277));
+			PlugInMenuEntry roomBookEntryDIN277 = new PlugInMenuEntry(this, ResourceHelper.GetString("strRoomBookDIN277"), MenuCategories.Project_Tools, SubMenuCategories.Project_Reports, new MenuEntryEventHandler(ExportRoomBookDIN277));
 			plugInHost.MenuAddEntry(roomBookEntryDIN277);
 
 			// The help menu entry is added only when the host resolves a help file path; a null
@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.Quantities
 			m_HelpFilePath = plugInHost.GetHelpFilePath(ResourceHelper.GetString("strHelpFile"));
 			if (m_HelpFilePath != null)
 			{
-				PlugInMenuEntry menuEntryHelp = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"), MenuCategories.Help, SubMenuCategories.HelpPlugIn, new MenuEntryEventHandler(this.MenuHelpHandler));
+				PlugInMenuEntry menuEntryHelp = new PlugInMenuEntry(this, ResourceHelper.GetString("PlugInName"), MenuCategories.User_Plugins, SubMenuCategories.User_Pulgins, new MenuEntryEventHandler(this.MenuHelpHandler));
 				plugInHost.MenuAddEntry(menuEntryHelp);
 			}
 

@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.StartWizard
             // Add the menu.
 
             PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("strProjectWizard"),
-                MenuCategories.File, SubMenuCategories.FileNew, OnMenuEntryStartWizard, -1, null);
+                MenuCategories.Desk3D, SubMenuCategories.Planwork, OnMenuEntryStartWizard, -1, null);
             
             // Index 1 places the entry within the Planwork submenu.
             plugInMenuEntry.EntryIndex = 1;

@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 
 			//Add menu items
 			PlugInMenuEntry mainAreaMenu = new PlugInMenuEntry( this, Resources.Strings.strAreaCalculation, 
-				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, null, 0, null );
+				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, null, 0, null );
 			// The area menu is always active.
 			mainAreaMenu.Activate = MenuEntryActivation.Active;
 
@@ -168,15 +168,15 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			
 			// The numbers 1 to 3 give the order of the sub entries; the help entry uses 4.
 			PlugInMenuEntry floorAreaItem = new PlugInMenuEntry( this, Resources.Strings.strFloorAreas,
-				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, CreateTradeQuantitiesReport_Click, 1, null );
+				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, CreateTradeQuantitiesReport_Click, 1, null );
 			mainAreaMenu.SubEntries.Add( floorAreaItem );
 
 			PlugInMenuEntry wallAndCeilingAreaItem = new PlugInMenuEntry( this, Resources.Strings.strWallAndCeilingAreas,
-				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, CreateWallAndCeilingAreasReport_Click, 2, null );
+				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, CreateWallAndCeilingAreasReport_Click, 2, null );
 			mainAreaMenu.SubEntries.Add( wallAndCeilingAreaItem );
 
 			PlugInMenuEntry roofAreaItem = new PlugInMenuEntry(this, Resources.Strings.strRoofAreas,
-				MenuCategories.PlugIns, SubMenuCategories.ToolsPlugIns, CreateRoofAreasReport_Click, 3, null);
+				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, CreateRoofAreasReport_Click, 3, null);
 			mainAreaMenu.SubEntries.Add(roofAreaItem);
 
 			plugInHost.MenuAddEntry( mainAreaMenu );
@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			{
 				// add the menu entry:
 				PlugInMenuEntry mi = new PlugInMenuEntry( this, ResourceHelper.GetString("PlugInName"), 
-					MenuCategories.Help, SubMenuCategories.HelpPlugIn, ShowHelp_Click,4, null );
+					MenuCategories.HelpInformation, SubMenuCategories.HelpPlugin, ShowHelp_Click,4, null );
 				plugInHost.MenuAddEntry( mi );
 			}
 

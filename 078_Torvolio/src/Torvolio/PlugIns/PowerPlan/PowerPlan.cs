@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.PowerPlan
 			plugInHost.RegisterBaseObjectType(powerCategory, typeof(PowerSymbol), Resources.strPowerSymbolPlural, true);
 			plugInHost.RegisterBasePropertiesObject(new PowerSymbolProperties(typeof(PowerSymbol), 0, 0.3, 0.3));
 			plugInHost.RegisterBasePropertiesObject(new RoomPowerEquipmentProperties(typeof(BRoom), 0));
-			PlugInMenuEntry menuEntry = new PlugInMenuEntry(this, Resources.strPlugInName, MenuCategories.Tools, SubMenuCategories.ToolsPlugIns, new MenuEntryEventHandler(ToolPowerWizard_Menu), -1, null);
+			PlugInMenuEntry menuEntry = new PlugInMenuEntry(this, Resources.strPlugInName, MenuCategories.Tools, SubMenuCategories.BuildingPlanning, new MenuEntryEventHandler(ToolPowerWizard_Menu), -1, null);
 			plugInHost.MenuAddEntry(menuEntry);
 			// Register the tool that should be used for power symbols
 			IFileTypeCategory fileCategory = IOManager.IOCategories[AECCategoryType.PowerSymbols];
