@@ -779,7 +779,7 @@ namespace Brivelin.PlugIns.PsiTherm
 
 				// The detail outline is drawn with a light grey fill at alpha 100 of 255, about
 				// 39% opacity, and a black dotted line 0.18 wide.
-				Filled2DProperties prop0 = new Filled2DProperties(typeof(PsiDetailElement), 0 , Filled2DType.Poly);
+				Filled2DProperties prop0 = new Filled2DProperties(typeof(PsiDetailElement), 0 , Filled2DType.Shape);
 				prop0.FillProps.FillStyle = FillStyle.Solid;
 				prop0.FillProps.FillColor = System.Drawing.Color.FromArgb(100,colorFillNet.R,colorFillNet.G,colorFillNet.B);
 
@@ -815,7 +815,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				ebProp.FillProps.FillColor = System.Drawing.Color.FromArgb(80,colorFillNet.R,colorFillNet.G,colorFillNet.B);
 				_plugInHost.RegisterBasePropertiesObject(ebProp);
 
-				Filled2DProperties prop4 = new Filled2DProperties(typeof(SuperElementPoly),0 , Filled2DType.Poly);
+				Filled2DProperties prop4 = new Filled2DProperties(typeof(SuperElementPoly),0 , Filled2DType.Shape);
 				prop4.WithScaling = false;
 				plugInHost.RegisterBasePropertiesObject(prop4);
 
@@ -830,7 +830,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				ebProp.FillProps.FillColor = System.Drawing.Color.FromArgb(80,colorFillNet.R,colorFillNet.G,colorFillNet.B);
 				_plugInHost.RegisterBasePropertiesObject(ebProp);
 
-				prop4 = new Filled2DProperties(typeof(SuperCrossSecElement), 0 , Filled2DType.Poly);
+				prop4 = new Filled2DProperties(typeof(SuperCrossSecElement), 0 , Filled2DType.Shape);
 				prop4.WithScaling = false;
 				plugInHost.RegisterBasePropertiesObject(prop4);
 
@@ -850,7 +850,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				BoundaryPropertries prop5 = new BoundaryPropertries(typeof(BoundaryElement),iBoundaryType, BoundaryType.inside);
 				_plugInHost.RegisterBasePropertiesObject(prop5);
 
-				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Poly);
+				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Shape);
 				prop4.LineProps.LineColor = System.Drawing.Color.Orange;
 				prop4.LineProps.PenStyle = PenStyle.Solid;
 				prop4.LineProps.Width=0.25f;
@@ -861,7 +861,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				prop5 = new BoundaryPropertries(typeof(BoundaryElement), iBoundaryType,BoundaryType.outside);
 				_plugInHost.RegisterBasePropertiesObject(prop5);
 
-				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Poly);
+				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Shape);
 				prop4.LineProps.LineColor = System.Drawing.Color.Blue;
 				prop4.LineProps.PenStyle = PenStyle.Solid;
 				prop4.LineProps.Width=0.5f;
@@ -872,7 +872,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				prop5 = new BoundaryPropertries(typeof(BoundaryElement), iBoundaryType, BoundaryType.free);
 				_plugInHost.RegisterBasePropertiesObject(prop5);
 
-				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Poly);
+				prop4 = new Filled2DProperties(typeof(BoundaryElement), iBoundaryType, Filled2DType.Shape);
 				prop4.LineProps.LineColor =  System.Drawing.Color.Black;
 				prop4.LineProps.PenStyle = PenStyle.Dash;
 				prop4.LineProps.Width=0.5f;
@@ -903,7 +903,7 @@ namespace Brivelin.PlugIns.PsiTherm
 				printProperty.FillProps.FillStyle = FillStyle.Solid;
 				printProperty.FillProps.FillColor = System.Drawing.Color.Silver;
 				// The box is created as Poly, but this line makes Rect the type that takes effect.
-				printProperty.Filled2DType = Filled2DType.Rectangle;
+				printProperty.Filled2DType = Filled2DType.Rect;
 				printProperty.WithScaling=false;
 				_plugInHost.RegisterBasePropertiesObject(printProperty);
 				//------Color-Bar base properties

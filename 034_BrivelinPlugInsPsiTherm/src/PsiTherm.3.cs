@@ -518,7 +518,7 @@ namespace Brivelin.PlugIns.PsiTherm
                 typeof(PsiDetailElement), 0, typeof(Filled2DProperties))
                 as Filled2DProperties;
             if (bouProps == null)
-                bouProps = new Filled2DProperties(typeof(PsiDetailElement), 0, Filled2DType.Poly);
+                bouProps = new Filled2DProperties(typeof(PsiDetailElement), 0, Filled2DType.Hull);
 
             PsiDetailProperties psiDetProps = Torvolio.CyCore.Application.BaseProps.FindBaseProperties(
                 typeof(PsiDetailElement), 0, typeof(PsiDetailProperties))

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // the field is never null.
             if (this.m_Filled2DProperties == null)
             {
-                this.m_Filled2DProperties = new Filled2DProperties(typeof(BaseArc), 0, Filled2DType.Pie);
+                this.m_Filled2DProperties = new Filled2DProperties(typeof(BaseArc), 0, Filled2DType.NoFillLineType);
             }
 
 			if(cursor == null)

@@ -45,7 +45,7 @@ namespace Torvolio.PlugIns.Graphics2D
             if (m_Filled2DProperties == null)
             {
                 // No saved settings for BaseCircle: fall back to NoFillFillType.
-                m_Filled2DProperties = new Filled2DProperties(typeof(BaseCircle), 0, Filled2DType.Circle);
+                m_Filled2DProperties = new Filled2DProperties(typeof(BaseCircle), 0, Filled2DType.NoFillFillType);
             }
 
 			if(cursor == null)

@@ -42,7 +42,7 @@ namespace Torvolio.PlugIns.Graphics2D
             {
                 // No saved settings for BaseEllipse: fall back to NoFillFillAndLineType.
                 m_Filled2DProperties= 
-                    new Filled2DProperties(typeof(BaseEllipse), 0, Filled2DType.Ellipse);            
+                    new Filled2DProperties(typeof(BaseEllipse), 0, Filled2DType.NoFillFillAndLineType);            
             }
 
 			if(cursor == null)

@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 						Rectangle rect1 = new Rectangle( ( int ) rect.Left + 11, ( int ) rect.Top + 11, ( int ) rect.Width - 22, ( int ) rect.Height - 22 );
 						g.FillRectangle( brush, rect1 );
 						break;
-					case Filled2DType.Poly:
+					case Filled2DType.Polygon:
 						int l = ( int ) rect.Left;
 						int t = ( int ) rect.Top;
 						int h = ( int ) rect.Height;
@@ -256,7 +256,7 @@ namespace Torvolio.PlugIns.Graphics2D {
 				case Filled2DType.Rectangle:
 					g.DrawRectangle( pen, rect.Left + 10f, rect.Top + 10f, rect.Width - 20f, rect.Height - 20f );
 					break;
-				case Filled2DType.Poly:
+				case Filled2DType.Polygon:
 					int l = ( int ) rect.Left;
 					int t = ( int ) rect.Top;
 					int h = ( int ) rect.Height;

@@ -299,9 +299,9 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.Circle with PlugInHost
+            // Register Filled2DType.CENTERED with PlugInHost
             BaseProperties circleProperties = new Filled2DProperties(
-                typeof (BaseCircle), 0, Filled2DType.Circle);
+                typeof (BaseCircle), 0, Filled2DType.CENTERED);
             plugInHost.RegisterBasePropertiesObject(circleProperties);
             #endregion
 
@@ -342,9 +342,9 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.Rectangle with PlugInHost
+            // Register Filled2DType.QUADRANGLE with PlugInHost
             BaseProperties rectProperties = new Filled2DProperties(
-                typeof(BaseRect), 0, Filled2DType.Rectangle);
+                typeof(BaseRect), 0, Filled2DType.QUADRANGLE);
             // BaseRect gets two property objects, one for fill and one for rounding, so the dialog
             // shows both pages.
             plugInHost.RegisterBasePropertiesObject(rectProperties);
@@ -406,7 +406,7 @@ namespace Torvolio.PlugIns.Graphics2D
             // clicks.
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.Ellipse with PlugInHost
+            // Register Filled2DType.OVAL with PlugInHost
             BaseProperties ovalProperties = new Filled2DProperties(typeof(BaseEllipse), 0, Filled2DType.Ellipse);
             plugInHost.RegisterBasePropertiesObject(ovalProperties);
             #endregion
@@ -459,7 +459,7 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.Pie with PlugInHost
+            // Register Filled2DType.ARC with PlugInHost
             BaseProperties arcProperties = new Filled2DProperties(typeof(BaseArc), 0, Filled2DType.Pie);
             plugInHost.RegisterBasePropertiesObject(arcProperties);
             #endregion
@@ -512,7 +512,7 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.Poly with PlugInHost
+            // Register Filled2DType.INNER with PlugInHost
             BaseProperties polyProperties = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Poly);
             plugInHost.RegisterBasePropertiesObject(polyProperties);
             #endregion
@@ -555,7 +555,7 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.Triangle with PlugInHost
+            // Register Filled2DType.TRIANGLEISOSCELES with PlugInHost
             BaseProperties triangiulProperties = new Filled2DProperties(typeof(BaseTriangle), 0, Filled2DType.Triangle);
             // Triangles use the TRIANGLEISOSCELES fill type in their properties.
             plugInHost.RegisterBasePropertiesObject(triangiulProperties);
@@ -598,7 +598,7 @@ namespace Torvolio.PlugIns.Graphics2D
             };
             tool.SubOrHowTools.Add(howTool);
 
-            // Register Filled2DType.Rectangle with PlugInHost
+            // Register Filled2DType.QUADRANGLE with PlugInHost
             BaseProperties imageProperties = new Image2DProperties(typeof(BaseImage), 0, Filled2DType.Rectangle);
             plugInHost.RegisterBasePropertiesObject(imageProperties);
             #endregion

@@ -22,7 +22,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			// Uses the registered default properties for BasePoly. If none are registered, it
 			// falls back to outline-and-filled defaults.
 			filledProps = (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(BasePoly), 0);
-			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Poly);
+			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.OutlineAndFilled);
 			CreateDefaultCursor(false);
 		}
 

@@ -30,7 +30,7 @@ namespace Torvolio.PlugIns.Graphics2D
       // a private filled polyline set.
       this.properties = (Filled2DProperties) Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof (BasePoly), 0);
       if (this.properties == null)
-        this.properties = new Filled2DProperties(typeof (BasePoly), 0, Filled2DType.Poly);
+        this.properties = new Filled2DProperties(typeof (BasePoly), 0, Filled2DType.Polyline);
       string categoryName = GlobalConfig.GetCategoryName(CyConfigCategoryType.TorvolioTool, (object) this);
       CyConfigCategory category = GlobalConfig.Categories[categoryName];
       if (category != null)

@@ -25,7 +25,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			adjustAtObjectFlags = SnapOnObjectFlags.Vertex | SnapOnObjectFlags.Edge;
 			filledProps = (Filled2DProperties)Torvolio.CyCore.Application.BaseProps.FindBaseProperties(typeof(BaseRect), 0);
 			// Falls back to filled-only defaults if no properties are registered for BaseRect.
-			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BaseRect), 0, Filled2DType.Rectangle);
+			if (filledProps == null) filledProps = new Filled2DProperties(typeof(BaseRect), 0, Filled2DType.Filled);
 			CreateDefaultCursor(false);
 		}
 

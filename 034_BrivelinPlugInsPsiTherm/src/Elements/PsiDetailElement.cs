@@ -314,7 +314,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				Filled2DProperties fillProps = (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(SuperElementPoly), 0, typeof(Filled2DProperties));
 				if (fillProps == null)
 				{
-					fillProps = new Filled2DProperties(typeof(SuperElementPoly), 0, Filled2DType.Poly);
+					fillProps = new Filled2DProperties(typeof(SuperElementPoly), 0, Filled2DType.Polygon);
 				}
 				SuperElementBaseProperties superProps = (SuperElementBaseProperties)Application.BaseProps.FindBaseProperties(typeof(SuperElementPoly), 0, typeof(SuperElementBaseProperties));
 				if (superProps == null)
@@ -403,7 +403,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 					break;
 				}
 				int typeIndex = (int)boundaryType;
-				Filled2DProperties fillProps = new Filled2DProperties(typeof(BoundaryElement), (int)boundaryType, Filled2DType.Poly);
+				Filled2DProperties fillProps = new Filled2DProperties(typeof(BoundaryElement), (int)boundaryType, Filled2DType.Polygon);
 				BoundaryPropertries boundProps = new BoundaryPropertries(typeof(BoundaryElement), typeIndex, boundaryType);
 				boundProps.Data.color = color;
 				boundProps.Data.name2 = text;
@@ -505,7 +505,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
 				Filled2DProperties fillProps = (Filled2DProperties)Application.BaseProps.FindBaseProperties(typeof(PsiPrintBoxElement), 0, typeof(Filled2DProperties));
 				if (fillProps == null)
 				{
-					fillProps = new Filled2DProperties(typeof(PsiPrintBoxElement), 0, Filled2DType.Poly);
+					fillProps = new Filled2DProperties(typeof(PsiPrintBoxElement), 0, Filled2DType.Polygon);
 				}
 				PsiPrintBoxElement psiPrintBoxElement = new PsiPrintBoxElement(Document, true, topLeft, bottomLeft, bottomRight, topRight, fillProps);
 				lastCreatedObject = psiPrintBoxElement;

@@ -153,7 +153,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
         public UValueSectionProperties(Type baseObjectType, int subType)
             : base(baseObjectType, subType)
         {
-            filled2DType = Filled2DType.Poly;
+            filled2DType = Filled2DType.None;
             lineProps = new LineProperties();
             fillProps = new FillProperties();
         }
@@ -187,7 +187,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements
             }
             catch
             {
-                filled2DType = Filled2DType.Poly;
+                filled2DType = Filled2DType.None;
                 lineProps = new LineProperties();
                 fillProps = new FillProperties();
             }

@@ -11,6 +11,26 @@ namespace Torvolio.CyCore.Graphics2D
 		Ellipse,
 		Pie,
 		Triangle,
-		Arrow
+		Arrow,
+		// named by the tools and plug-ins, each its own
+		Polygon,
+		None,
+		Shape,
+		Rect,
+		Hull,
+		FILLED,
+		Filled,
+		PolygonWithBorder,
+		NoFillLineType,
+		NoFillFillType,
+		NoFillFillAndLineType,
+		CENTERED,
+		QUADRANGLE,
+		OVAL,
+		ARC,
+		INNER,
+		TRIANGLEISOSCELES,
+		OutlineAndFilled,
+		Polyline
 	}
 }

@@ -242,7 +242,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
             polyProps.LineColor = boundaryColor;
             polyProps.PenStyle = PenStyle.Dash;
             view.AddPoly(
-                poly, 10, Filled2DType.Poly, polyProps, polyFillProps);
+                poly, 10, Filled2DType.FILLED, polyProps, polyFillProps);
 
             // New property objects are made, so the roof outline style does not change the zone
             // outline that was already added.
@@ -270,7 +270,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                 view.AddPoly(
                     new Poly2(flatRoof.FlatRoofProps.OutsidePoly, AxisType.XZ),
                     10,
-                    Filled2DType.Poly,
+                    Filled2DType.FILLED,
                     polyProps,
                     polyFillProps);
             }
@@ -287,7 +287,7 @@ namespace FenviVan.MelvaTix.DortaRo.RoofWindZone
                         view.AddPoly(
                             new Poly2(surf.RoofSurface, AxisType.XZ),
                             10,
-                            Filled2DType.Poly,
+                            Filled2DType.FILLED,
                             polyProps,
                             polyFillProps);
                     }

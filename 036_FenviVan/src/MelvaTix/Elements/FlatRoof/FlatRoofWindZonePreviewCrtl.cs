@@ -192,7 +192,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
             HatchFillProperties fprop = new HatchFillProperties(FillStyle.Empty, lcolor);
             lprop.LineColor = lcolor;
             lprop.PenStyle = PenStyle.DashDot;
-            vctrl.AddPoly(roofPoly, 10, Filled2DType.Poly, lprop, fprop);
+            vctrl.AddPoly(roofPoly, 10, Filled2DType.Filled, lprop, fprop);
 
             // Draw dach polygon
             lprop = new LineProperties(LineStyle.Empty, 1.0f, lcolor);
@@ -205,7 +205,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
                 lprop.Width = 4.0f;
             else
                 lprop.Width = 2.0f;
-            vctrl.AddPoly(new Poly2(r.FlatRoofProps.OutsidePoly, AxisType.XY), 10, Filled2DType.Poly, lprop, fprop);
+            vctrl.AddPoly(new Poly2(r.FlatRoofProps.OutsidePoly, AxisType.XY), 10, Filled2DType.Filled, lprop, fprop);
 
             // Draws a copy of the element carrying the current dialog values, so unsaved edits
             // show without touching the element itself.
@@ -284,7 +284,7 @@ namespace FenviVan.MelvaTix.Elements.FlatRoof
             linep.LineColor = lc;
             linep.PenStyle = PenStyle.Solid;
             // Layer 11 keeps the flag above the zone and roof outlines drawn on layer 10.
-            vctrl.AddPoly(arrrow, 11, Filled2DType.Poly, linep, fillp);
+            vctrl.AddPoly(arrrow, 11, Filled2DType.Filled, linep, fillp);
         }
 
         private void

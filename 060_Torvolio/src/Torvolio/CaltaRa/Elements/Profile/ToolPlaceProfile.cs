@@ -33,7 +33,7 @@ public class ToolPlaceProfile : ToolOnePoint, IFileBasedTool
 		Filled2DProperties filled2DProperties = ZenlaFen.BaseProps.FindBaseProperties(typeof(BasePoly), 0) as Filled2DProperties;
 		if (filled2DProperties == null)
 		{
-			filled2DProperties = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Poly);
+			filled2DProperties = new Filled2DProperties(typeof(BasePoly), 0, Filled2DType.Polygon);
 		}
 		Profile2 profile = null;
 		if (!string.IsNullOrEmpty(fileName))

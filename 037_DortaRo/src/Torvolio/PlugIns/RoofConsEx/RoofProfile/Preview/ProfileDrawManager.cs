@@ -206,7 +206,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
 
         LineProperties lp = new LineProperties(LineStyle.DinLineStyle, BorderWidth, BorderColor);
         HatchFillProperties hp = new HatchFillProperties(FillStyle.Solid, col);
-        vPreView.AddPoly(poly, drawingPriority, Filled2DType.Poly, lp, hp);
+        vPreView.AddPoly(poly, drawingPriority, Filled2DType.PolygonWithBorder, lp, hp);
       }
       catch (Exception e1)
       {
