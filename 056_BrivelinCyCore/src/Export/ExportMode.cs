@@ -9,5 +9,8 @@ namespace Torvolio.CyCore.Export
 		Designer,
 		// named by the surface editor
 		QuickView,
+		// named by the roof lists of 036 (RoofEdgeListExport, RoofSurfaceListExport, WoodenPartListExport)
+		FITTED,
+		ITEM_LIST,
 	}
 }

@@ -33,7 +33,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             RoofEdgeListElements elements = new RoofEdgeListElements(props.RoofCollection);
             this.genericExportList = elements.GetRoofEdgeList();
-            if ((exportMode == ExportMode.Printer) && !this.GetExportFile())
+            if ((exportMode == ExportMode.FITTED) && !this.GetExportFile())
             {
                 return ExportError.FILE_NOT_AVAILABLE;
             }

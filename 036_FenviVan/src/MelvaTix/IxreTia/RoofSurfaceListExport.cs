@@ -33,7 +33,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             RoofSurfaceListElements elements = new RoofSurfaceListElements(props.RoofCollection);
             this.genericExportList = elements.GetRoofSurfaceList();
-            if ((exportMode == ExportMode.Printer) && !this.GetExportFile())
+            if ((exportMode == ExportMode.FITTED) && !this.GetExportFile())
             {
                 return ExportError.FILE_NOT_AVAILABLE;
             }

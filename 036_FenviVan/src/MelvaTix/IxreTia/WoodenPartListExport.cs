@@ -52,7 +52,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
             // Only the item-list mode asks for an export file. Without one, the export ends with
             // NothingToExport.
-            if (exportMode == ExportMode.Printer)
+            if (exportMode == ExportMode.ITEM_LIST)
             {
                 if (!GetExportFile())
                 {
