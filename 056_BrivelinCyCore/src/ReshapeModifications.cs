@@ -12,5 +12,22 @@ namespace Torvolio.CyCore
 		Resize = 1 << 0,
 		Move = 1 << 1,
 		Scale = 1 << 2,
+		// named by the elements and tools, each its own
+		Moving = 1 << 3,
+		FaceBoundsModification = 1 << 4,
+		PlaneModification = 1 << 5,
+		EdgeModification = 1 << 6,
+		RelocateXY = 1 << 7,
+		EditFormula = 1 << 8,
+		Copy = 1 << 9,
+		Rotate = 1 << 10,
+		Mirror = 1 << 11,
+		AddRemovePoints = 1 << 12,
+		MovePoints = 1 << 13,
+		ROTATE = 1 << 14,
+		/// <summary>The same statement of 060 Brivelin/CyAEC/Elements/BaseSolidConstruction.cs (IsModifiableBy) names Move.</summary>
+		Orten = Move,
+		/// <summary>The same statement of 051 ConstructionalParts/Building/ExtendBuildingTool.cs names Moving.</summary>
+		Translation = Moving,
 	}
 }

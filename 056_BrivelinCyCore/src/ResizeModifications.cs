@@ -13,6 +13,9 @@ namespace Torvolio.CyCore
 		Depth = 0x02,
 		Height = 0x04,
 		lengthmove = 0x08,
+		// named by the slab elements of 033
+		Shortening = 0x10,
+		ByHeight = 0x20,
 		All = Width | Depth | Height
 	}
 }

@@ -394,7 +394,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                                 var reshapeable = baseObject3 as IReshapeable;
                                                 var flag6 = reshapeable != null;
                                                 // Objects that refuse translation are never picked.
-                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Move))
+                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Translation))
                                                 {
                                                     var geometricData = reshapeable.GeometricData;
                                                     var flag7 = geometricData != null;

@@ -151,8 +151,8 @@ namespace DortaRo.Elements.SlabElements
       // Every modification, including unknown ones, is allowed.
       switch (modification)
       {
-        case ResizeModifications.Width:
-        case ResizeModifications.Height:
+        case ResizeModifications.Shortening:
+        case ResizeModifications.ByHeight:
         default:
           return true;
       }

@@ -1153,7 +1153,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // Edge, plane and face-bounds reshapes are refused. Reshaping only moves the position
             // (see Reshape).
-            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.Resize | ReshapeModifications.Resize | ReshapeModifications.Resize))
+            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.EdgeModification | ReshapeModifications.PlaneModification | ReshapeModifications.FaceBoundsModification))
                 return false;
 
             return true;

@@ -870,8 +870,8 @@ namespace Torvolio.CaltaRa.Elements
 		public bool IsModifiableBy(ReshapeModifications modification)
 		{
 			// Only moving in XY is offered as a reshape.
-			if (((int)modification & (int)ReshapeModifications.Move) ==
-				(int)ReshapeModifications.Move)
+			if (((int)modification & (int)ReshapeModifications.RelocateXY) ==
+				(int)ReshapeModifications.RelocateXY)
 			{
 				return true;
 			}

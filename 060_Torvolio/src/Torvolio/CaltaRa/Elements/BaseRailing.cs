@@ -1882,7 +1882,7 @@ namespace Torvolio.CaltaRa.Elements
         public bool IsModifiableBy(ReshapeModifications modification)
         {
             if (Torvolio.PrilaZo.FlagSet.AnyFlagsSet(modification, ReshapeModifications.Move |
-                                         ReshapeModifications.Move))
+                                         ReshapeModifications.Moving))
                 return true;
 
             return false;

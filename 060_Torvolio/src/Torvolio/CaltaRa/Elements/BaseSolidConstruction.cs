@@ -947,7 +947,7 @@ namespace Torvolio.CaltaRa.Elements
             // Orten.
             if (props.SolidTree.Root is CsgNodeExtrusion || props.SolidTree.Root is CsgNodeRotation || props.SolidTree.Root is CsgNodeSweep)
                 return true;
-            if ((modification & ReshapeModifications.Move) == ReshapeModifications.Move)
+            if ((modification & ReshapeModifications.Orten) == ReshapeModifications.Orten)
                 return true;
             return false;
         }

@@ -521,7 +521,7 @@ namespace Torvolio.CaltaRa.Elements {
         /// <returns></returns>
         public bool IsModifiableBy(ReshapeModifications modification) {
             // Formula editing and moving through reshape are refused; everything else is allowed.
-            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.Resize | ReshapeModifications.Move)) {
+            if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.EditFormula | ReshapeModifications.Move)) {
                 return false;
             }
             return true;

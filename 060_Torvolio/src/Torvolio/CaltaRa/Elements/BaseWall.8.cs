@@ -575,8 +575,8 @@ public partial class BaseWall : AECElement, IAnchorPointsProvider, IMeasureInter
     {
         // Copy, move, rotate, scale and mirror are rejected here, because walls provide those
         // through their own overrides. Only shape edits of the center line pass.
-        return !FlagSet.AnyFlagsSet(modification, ReshapeModifications.Move | ReshapeModifications.Move |
-            ReshapeModifications.Move | ReshapeModifications.Scale | ReshapeModifications.Scale);
+        return !FlagSet.AnyFlagsSet(modification, ReshapeModifications.Copy | ReshapeModifications.Move |
+            ReshapeModifications.Rotate | ReshapeModifications.Scale | ReshapeModifications.Mirror);
     }
 
     /// <summary>

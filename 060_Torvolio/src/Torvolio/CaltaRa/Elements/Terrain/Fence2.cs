@@ -1002,7 +1002,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 
 		public bool IsModifiableBy(ReshapeModifications modification)
 		{
-			return FlagSet.AnyFlagsSet(modification, ReshapeModifications.Resize | ReshapeModifications.Move);
+			return FlagSet.AnyFlagsSet(modification, ReshapeModifications.AddRemovePoints | ReshapeModifications.MovePoints);
 		}
 
 		public bool AlwaysReshape3D => false;

@@ -389,7 +389,7 @@ namespace Torvolio.CaltaRa.Elements.Wiring
 
 		public bool IsModifiableBy(ReshapeModifications modification)
 		{
-			if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.Move))
+			if (FlagSet.AnyFlagsSet(modification, ReshapeModifications.ROTATE))
 			{
 				return false;
 			}
