@@ -54,10 +54,12 @@ namespace Torvolio.CyCore.Controls
 				switch (scope)
 				{
 					case ObjectScopeType.OwnerFoil:
+					case ObjectScopeType.Self:
 						if (ownerFoil != null)
 							foils.Add(ownerFoil);
 						break;
 					case ObjectScopeType.AllFoils:
+					case ObjectScopeType.All:
 						if (document != null)
 							foils.AddRange(document.GetSelectableFoils());
 						break;

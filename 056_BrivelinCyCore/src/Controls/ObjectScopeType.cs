@@ -23,7 +23,10 @@ namespace Torvolio.CyCore.Controls
 		///  The object affects all other objects which are part of its mutation group. The programm user can decide which objects
 		///  are part of the group and which ones should not be mutated.
 		/// </summary>
-		ChosenFoils
+		ChosenFoils,
+		// named by the solid subtraction's properties (060 SolidSubtractionProperties.cs), each its own
+		Self,
+		All
 	}
 	#endregion
 }

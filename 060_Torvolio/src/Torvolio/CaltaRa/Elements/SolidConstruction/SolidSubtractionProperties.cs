@@ -53,7 +53,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
             // Element and object settings start identical: both subtract, both limited to the own
             // foil, and both foil lists stay empty until OnParentUpdatedEventHandler fills them
             // from the parent.
-            elementScope = ObjectScopeType.OwnerFoil;
+            elementScope = ObjectScopeType.Self;
             elementFoils = new BaseObjectCollList();
             // IsUnique keeps a foil from appearing twice, so AddRange from another list or from
             // the document never duplicates entries.
@@ -64,7 +64,7 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
             excludedElementTypes = new TypeList();
             excludedElementTypes.IsUnique = true;
             objectSubtraction = true;
-            objectScope = ObjectScopeType.OwnerFoil;
+            objectScope = ObjectScopeType.Self;
             objectFoils = new BaseObjectCollList();
             objectFoils.IsUnique = true;
             objectFoils.Tag = objectScope;
@@ -97,14 +97,14 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
             elementSubtraction = true;
             // Only the line style is taken from the source construction; the subtraction settings
             // always start at their defaults because the source has none.
-            elementScope = ObjectScopeType.OwnerFoil;
+            elementScope = ObjectScopeType.Self;
             elementFoils = new BaseObjectCollList();
             elementFoils.IsUnique = true;
             elementFoils.Tag = elementScope;
             excludedElementTypes = new TypeList();
             excludedElementTypes.IsUnique = true;
             objectSubtraction = true;
-            objectScope = ObjectScopeType.OwnerFoil;
+            objectScope = ObjectScopeType.Self;
             objectFoils = new BaseObjectCollList();
             objectFoils.IsUnique = true;
             objectFoils.Tag = objectScope;
@@ -290,11 +290,11 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
                 elementSubtraction = category.GetValue<bool>("ElementSubtraction", true);
                 // Scopes are stored as int; a stored number outside the enum is cast through
                 // unchecked and kept as it is.
-                elementScope = (ObjectScopeType)category.GetValue<int>("ElementScope", (int)ObjectScopeType.OwnerFoil);
+                elementScope = (ObjectScopeType)category.GetValue<int>("ElementScope", (int)ObjectScopeType.Self);
 
                 // Read values for objects.
                 objectSubtraction = category.GetValue<bool>("ObjectSubtraction", true);
-                objectScope = (ObjectScopeType)category.GetValue<int>("ObjectScope", (int)ObjectScopeType.OwnerFoil);
+                objectScope = (ObjectScopeType)category.GetValue<int>("ObjectScope", (int)ObjectScopeType.Self);
             }
 
             // We need at least one material in any case:
@@ -722,12 +722,12 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
             {
                 switch (elementScope)
                 {
-                    case ObjectScopeType.OwnerFoil:
+                    case ObjectScopeType.Self:
                         elementFoils.Clear();
                         elementFoils.Add(parent.Foil);
                         break;
 
-                    case ObjectScopeType.AllFoils:
+                    case ObjectScopeType.All:
                         elementFoils.Clear();
                         elementFoils.AddRange(parent.Document.GetSelectableFoils());
                         break;
@@ -735,12 +735,12 @@ namespace Torvolio.CaltaRa.Elements.SolidConstruction
 
                 switch (objectScope)
                 {
-                    case ObjectScopeType.OwnerFoil:
+                    case ObjectScopeType.Self:
                         objectFoils.Clear();
                         objectFoils.Add(parent.Foil);
                         break;
 
-                    case ObjectScopeType.AllFoils:
+                    case ObjectScopeType.All:
                         objectFoils.Clear();
                         objectFoils.AddRange(parent.Document.GetSelectableFoils());
                         break;
