@@ -372,9 +372,9 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                             ViewMan2D.Representation2D rep2D = v2dMan.RepresentationFlags;
                             // Each flag counts as set only if its bit is present in the
                             // representation flags.
-                            props2D.Exact3DObjects = ViewMan2D.Representation2D.MeshObjectsExact == (rep2D & ViewMan2D.Representation2D.MeshObjectsExact);
-                            props2D.Contour3DObjects = ViewMan2D.Representation2D.MeshObjectsContour == (rep2D & ViewMan2D.Representation2D.MeshObjectsContour);
-                            props2D.SectionHiddenLine = ViewMan2D.Representation2D.HiddenLineSection == (rep2D & ViewMan2D.Representation2D.HiddenLineSection);
+                            props2D.Exact3DObjects = ViewMan2D.Representation2D.Exact3D == (rep2D & ViewMan2D.Representation2D.Exact3D);
+                            props2D.Contour3DObjects = ViewMan2D.Representation2D.Contour3D == (rep2D & ViewMan2D.Representation2D.Contour3D);
+                            props2D.SectionHiddenLine = ViewMan2D.Representation2D.SectionHiddenLines == (rep2D & ViewMan2D.Representation2D.SectionHiddenLines);
                         }
                     }
                     // init new member
@@ -412,27 +412,27 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
                     ViewMan2D.Representation2D rep2D = v2dMan.RepresentationFlags;
                     if (planProps2D.Exact3DObjects)
                     {
-                        rep2D |= ViewMan2D.Representation2D.MeshObjectsExact;
+                        rep2D |= ViewMan2D.Representation2D.Exact3D;
                     }
                     else
                     {
-                        rep2D &= ~ViewMan2D.Representation2D.MeshObjectsExact;
+                        rep2D &= ~ViewMan2D.Representation2D.Exact3D;
                     }
                     if (planProps2D.Contour3DObjects)
                     {
-                        rep2D |= ViewMan2D.Representation2D.MeshObjectsContour;
+                        rep2D |= ViewMan2D.Representation2D.Contour3D;
                     }
                     else
                     {
-                        rep2D &= ~ViewMan2D.Representation2D.MeshObjectsContour;
+                        rep2D &= ~ViewMan2D.Representation2D.Contour3D;
                     }
                     if (planProps2D.SectionHiddenLine)
                     {
-                        rep2D |= ViewMan2D.Representation2D.HiddenLineSection;
+                        rep2D |= ViewMan2D.Representation2D.SectionHiddenLines;
                     }
                     else
                     {
-                        rep2D &= ~ViewMan2D.Representation2D.HiddenLineSection;
+                        rep2D &= ~ViewMan2D.Representation2D.SectionHiddenLines;
                     }
                     v2dMan.RepresentationFlags = rep2D;
                 }// end: child-viewmap processed

@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.Converter
         /// <summary>
         /// Symbols are always built from the unscaled 2D view of the mesh.
         /// </summary>
-        private const Representation2D replacementRepresentation = Representation2D.MeshObjectsExact;
+        private const Representation2D replacementRepresentation = Representation2D.UnScaled;
         private readonly WorkingMode workingMode;
         private bool includeSubfolders;
         private string folder = string.Empty;
