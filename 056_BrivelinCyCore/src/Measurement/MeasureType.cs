@@ -23,5 +23,9 @@ namespace Torvolio.CyCore.Measurement
 		YCoord,
 		/// <summary>The chain of a multi measure across the wall thicknesses.</summary>
 		Thickness,
+		// named by the previews of 036 (View2DPreviewCrtl) and 037 (RoofBattensForm) for the properties of their measures
+		Distance,
+		Height,
+		Length,
 	}
 }

@@ -403,7 +403,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             if (view_123d == null)
                 return null;
 
-            MeasureProperties prop = new MeasureProperties(MeasureType.Single);
+            MeasureProperties prop = new MeasureProperties(MeasureType.Distance);
             prop.TextProps.TextData.Height = 10f;
 
             return AddMeasure(line, distance, prop, control);
@@ -442,7 +442,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             if (view_123d == null)
                 return null;
 
-            MeasureProperties props = new MeasureProperties(MeasureType.Height1);
+            MeasureProperties props = new MeasureProperties(MeasureType.Height);
             props.TextProps.TextData.Height = 10f;
             // The displayed text is formatted from val, and val is also used as the z value of
             // both endpoints.
@@ -468,7 +468,7 @@ namespace FenviVan.MelvaTix.DortaRo.V2D
             if (view_123d == null)
                 return null;
 
-            MeasureProperties prop = new MeasureProperties(MeasureType.Height1);
+            MeasureProperties prop = new MeasureProperties(MeasureType.Height);
             prop.TextProps.TextData.Height = 10f;
             prop.TextProps.Text = prop.GetFormatedText(pitch);
 

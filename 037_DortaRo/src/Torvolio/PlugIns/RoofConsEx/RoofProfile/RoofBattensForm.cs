@@ -944,7 +944,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
       // here.
       if (first) ResetSelectionDraw();
 
-      var props = new MeasureProperties(MeasureType.Single);
+      var props = new MeasureProperties(MeasureType.Length);
       props.TextProps.TextData.Height = (float)(factor * roughness);
       props.TextProps.TextData.Color = System.Drawing.Color.Red;
       props.GuideLength = 0.2 * roughness;
