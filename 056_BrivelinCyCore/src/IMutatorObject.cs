@@ -26,7 +26,9 @@ namespace Torvolio.CyCore
 		/// </summary>
 		Enclosure,
 		// named by the solid subtractions, its own
-		Enclose
+		Enclose,
+		/// <summary>The same statements of 060 Brivelin/CyAEC/Elements/BaseSolidSubtraction.cs (CheckBounds) name Intersection.</summary>
+		Intersect = Intersection
 	}
 	#endregion
 

@@ -753,7 +753,7 @@ namespace Torvolio.CaltaRa.Elements {
 				if (subtractionPlane.EnclosesBounds(existSolidMin, existSolidMax)) {
 					return BoundsIntersectionType.Enclose;
 				} else if (subtractionPlane.IntersectsBounds(existSolidMin, existSolidMax)) {
-					return BoundsIntersectionType.Intersection;
+					return BoundsIntersectionType.Intersect;
 				} else {
 					return BoundsIntersectionType.None;
 				}
@@ -765,7 +765,7 @@ namespace Torvolio.CaltaRa.Elements {
 			if (ownSolidBounds.EnclosesBounds(targetBounds)) {
 				return BoundsIntersectionType.Enclose;
 			} else if (ownSolidBounds.IntersectsBounds(targetBounds)) {
-				return BoundsIntersectionType.Intersection;
+				return BoundsIntersectionType.Intersect;
 			}
 			return BoundsIntersectionType.None;
 		}
