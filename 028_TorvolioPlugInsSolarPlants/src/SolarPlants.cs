@@ -201,7 +201,7 @@ namespace Torvolio.PlugIns.SolarPlants
                 SubMenuCategories.Views, SolarView_Click)
             {
                 IsCheckable = true,
-                Activate = MenuEntryActivation.Active
+                Activate = MenuEntryActivation.ButtonClick
             };
             plugInHost.MenuAddEntry(configMenu);
             SolarWidgetEntryKey = configMenu.Key;

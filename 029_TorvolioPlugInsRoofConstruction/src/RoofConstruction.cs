@@ -346,7 +346,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			BaseProperties.AddingDialogPages += RoofConstruction.Properties_AddingDialogPages;
 			PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("menuTimberList"), MenuCategories.Output, SubMenuCategories.ResultsColored, new MenuEntryEventHandler(this.OnTimberListClick), -1, null)
 			{
-				Activate = MenuEntryActivation.Active
+				Activate = MenuEntryActivation.StaticAndDynamic
 			};
 			plugInHost.MenuAddEntry(plugInMenuEntry);
 			// These specialized tool types are set only if the host knows the file type category;

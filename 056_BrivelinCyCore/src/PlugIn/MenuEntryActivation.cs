@@ -8,6 +8,10 @@ namespace Torvolio.CyCore.PlugIn
 		/// <summary>enabled while a document is open</summary>
 		None,
 		/// <summary>enabled also without a document</summary>
-		Active
+		Active,
+		// named by the plug-ins (solar plants, roof construction, quantity survey), each its own
+		ButtonClick,
+		StaticAndDynamic,
+		NoDocOrWorksessions
 	}
 }

@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.QuantitySurvey
 			PlugInMenuEntry mainAreaMenu = new PlugInMenuEntry( this, Resources.Strings.strAreaCalculation, 
 				MenuCategories.AppOptionsAuditEpwPlugIns, SubMenuCategories.AppPlugIns, null, 0, null );
 			// The area menu is always active.
-			mainAreaMenu.Activate = MenuEntryActivation.Active;
+			mainAreaMenu.Activate = MenuEntryActivation.NoDocOrWorksessions;
 
 			//Add sub menu items for area calculation
 			mainAreaMenu.SubEntries = new List<PlugInMenuEntry>();		
