@@ -291,7 +291,7 @@ namespace Torvolio.ZenlaFen
                 toolbarsManager.Tools.Add(tool);
                 syncInfo.Add(new KeyValuePair<ToolBase, MenuEntry>(tool, entry));
             }
-            else if (entry.MenuEntryType == MenuEntry.EntryType.Check)
+            else if (entry.MenuEntryType == MenuEntry.EntryType.StateButton)
             {
                 var sbTool = new StateButtonTool(entry.EntryID.ToString());
                 if (entry.DocumentRelated)
@@ -309,7 +309,7 @@ namespace Torvolio.ZenlaFen
                 toolbarsManager.Tools.Add(tool);
                 syncInfo.Add(new KeyValuePair<ToolBase, MenuEntry>(tool, entry));
             }
-            else if (entry.MenuEntryType == MenuEntry.EntryType.Popup)
+            else if (entry.MenuEntryType == MenuEntry.EntryType.PopUp)
             {
                 var puTool = new PopupMenuTool(entry.EntryID.ToString())
                 {

@@ -19,7 +19,10 @@ namespace Torvolio.CyCore.PlugIn
 			/// <summary>a button that stays checked or unchecked</summary>
 			Check,
 			/// <summary>a popup menu holding the sub entries</summary>
-			Popup
+			Popup,
+			// the window's names (003 MDIParent.6.cs): its twin 075 mdiparent.7.cs makes the same tools for Check and Popup
+			StateButton = Check,
+			PopUp = Popup
 		}
 
 		private readonly Guid entryID;
