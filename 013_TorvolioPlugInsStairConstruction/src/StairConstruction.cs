@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.StairConstruction
             noteToolData.SubOrHowTools.Add( StairConstructionTool3HowElementData );
 
             // Places the category in the Stairs group of the Build ribbon tab.
-            plugInHost.CategoryAddTools( groupPlugInContainer, ApplicationRibbonTabs.Building,
+            plugInHost.CategoryAddTools( groupPlugInContainer, ApplicationRibbonTabs.Build,
                                          BuildingRibbonGroups.Stairs.ToString() );
 
             // Register AddingDialogPages-Event for AEC-StairProperties

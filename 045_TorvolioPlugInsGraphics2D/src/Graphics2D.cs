@@ -605,7 +605,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
             // The drawing category goes into the WorkPlane tab. This call must come after every
             // tool has been added to categoryAndTools.
-            plugInHost.CategoryAddTools(categoryAndTools, ApplicationRibbonTabs.Layout,
+            plugInHost.CategoryAddTools(categoryAndTools, ApplicationRibbonTabs.WorkPlane,
                 LayoutRibbonGroups.Graphic.ToString());
             #endregion
 

@@ -34,5 +34,8 @@ namespace Torvolio.CyCore
 		RibbonVIEW3D,
 		// named by the surface editor
 		Insert,
+		// named by the stair construction and the 2D graphics plug-ins, each its own
+		Build,
+		WorkPlane,
 	}
 }

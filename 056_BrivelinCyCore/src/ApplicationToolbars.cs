@@ -16,5 +16,7 @@ namespace Torvolio.CyCore
 		View,
 		View3D,
 		Type4,
+		// named by the document viewer (035 DocumentViewer.8.cs)
+		FoilToolbar,
 	}
 }

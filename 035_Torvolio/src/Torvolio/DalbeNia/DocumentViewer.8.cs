@@ -48,7 +48,7 @@ namespace Torvolio.DalbeNia
 			toolData.ToolClickHandler = PromptChangeSelectedFoil;
 			List<Image> imageList = new List<Image>();
 			imageList.Add(Torvolio.CyCore.ResourceHelper.LoadBitmap("imgCreatePerspectiveView"));
-			Torvolio.CyCore.Application.MDIParent.ToolbarAddTool(ApplicationToolbars.Standard, imageList, toolData, 6);
+			Torvolio.CyCore.Application.MDIParent.ToolbarAddTool(ApplicationToolbars.FoilToolbar, imageList, toolData, 6);
 		}
 	}
 }
