@@ -402,14 +402,14 @@ namespace Torvolio.PlugIns.PlanComposition.PlanChild
 
             System.Drawing.Color color = lineProperties.LineColor;
 
-            if (FlagSet.AllFlagsSet(drawingFlags, V2DObjectDrawingFlags.Highlighted))
+            if (FlagSet.AllFlagsSet(drawingFlags, V2DObjectDrawingFlags.Selected))
             {
                 color = DrawUtil.HighlightColor;
             }
 
             // Inactive is applied after Selected, so an inactive selected child is drawn in a pale
             // highlight color.
-            if (FlagSet.AllFlagsSet(drawingFlags, V2DObjectDrawingFlags.Pale))
+            if (FlagSet.AllFlagsSet(drawingFlags, V2DObjectDrawingFlags.Inactive))
             {
                 color = DrawUtil.PaleColorFrom(color);
             }
