@@ -199,7 +199,7 @@ namespace Torvolio.PlugIns.StairConstruction
 		{
 			// Views are re-enabled only if this call disabled them, and this also happens after an
 			// exception.
-			bool	unlock	= document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+			bool	unlock	= document.DisableAllViewMans(ViewManEnableToggleFlags.Top3DOnly);
 
             try
             {

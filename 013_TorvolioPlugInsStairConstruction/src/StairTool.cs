@@ -232,7 +232,7 @@ namespace Torvolio.PlugIns.StairConstruction
             // 2D redraws stay off while the stair is built and the dialog is open; they are
             // switched back on in the finally block only when this call turned them off.
             bool w2 = this.document.DisableAllViewMans(
-            ViewManEnableToggleFlags.AccumulateUpdates);
+            ViewManEnableToggleFlags.DRAW2D);
             try
             {
                 BaseStairProperties stairProps =

@@ -132,7 +132,7 @@ namespace Torvolio.PlugIns.RoofConstruction
           if (DialogResult.OK == dialog.ShowDialog(parent, obj))
           {
             // DISABLE
-            bool enabledLastState = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+            bool enabledLastState = document.DisableAllViewMans(ViewManEnableToggleFlags.Both);
             bool disabledClip = AECManager.DisableClipping();
 
             try

@@ -897,7 +897,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			BFoil activeFoil = a_iView.ActiveFoil;
 			try
 			{
-				flag = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+				flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Layout);
 				XMLRoofImport xmlroofImport = new XMLRoofImport(a_iView.Document, a_iView.ActiveFoil);
 				if (xmlroofImport.OpenAndCreate())
 				{

@@ -54,7 +54,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 				{
 					// View updates are suspended during the rebuild and insertion. The finally
 					// block re-enables them only if this call disabled them.
-					unlockViewManEvents = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+					unlockViewManEvents = doc.DisableAllViewMans(ViewManEnableToggleFlags.IgnoreIsValidMode);
 
 					// Materials chosen in the dialog become the defaults for the next roof.
 					defaultProperties.Materials.CopyValuesFrom(roof.RoofProps.Materials);

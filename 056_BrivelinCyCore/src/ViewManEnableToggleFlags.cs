@@ -67,6 +67,18 @@ namespace Torvolio.CyCore
 		Viewing = 1L << 50,
 		Visu = 1L << 51,
 		updateMask = 1L << 52,
+		Top3DOnly = 1L << 53,
+		DRAW2D = 1L << 54,
+		ViewMansOnlyFlag = 1L << 55,
+		Both = 1L << 56,
+		Opening = 1L << 57,
+		Layout = 1L << 58,
+		RedrawViews = 1L << 59,
+		eViewBlockRequired = 1L << 60,
+		IgnoreIsValidMode = 1L << 61,
+		ToggleViewMans = 1L << 62,
+		CauseRefresh = 1L << 63,
+		// no bit is left for the other names that the parts 036, 037, 050, 060 and 078 pass (they stay AccumulateUpdates)
 		// the same as another member, as a first-commit file shows:
 		/// <summary>014 Wall/ExtendWallTool.cs HighlightWalls disables with External where its twin 060 CaltaRa/Elements/Wall/ExtendWallTool.cs (ShowTopViewEdgesBla) names Insert.</summary>
 		External = Insert,

@@ -63,7 +63,7 @@ namespace ArConImport {
 				xmlDoc.Load(fileName);
 
 				//Document
-				wasViewVisible = doc.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+				wasViewVisible = doc.DisableAllViewMans(ViewManEnableToggleFlags.ViewMansOnlyFlag);
 
 				AECManager.DisableClipping();
 

@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 
 			// View managers are paused during insertion and re-enabled in finally only if this
 			// call disabled them.
-			bool restoreViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+			bool restoreViewMans = document.DisableAllViewMans(ViewManEnableToggleFlags.Opening);
 			try
 			{
 				BaseRoofWindow roofWindow = cursoringObject.Clone() as BaseRoofWindow;

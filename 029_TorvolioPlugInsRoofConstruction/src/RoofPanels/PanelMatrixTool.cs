@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 
             // Redraws are held back during the batch insert. The finally block re-enables them
             // only if this call disabled them.
-            bool enableViewMan = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+            bool enableViewMan = document.DisableAllViewMans(ViewManEnableToggleFlags.RedrawViews);
             try
             {
                 // The roof is taken out of the views while children are added, and put back after

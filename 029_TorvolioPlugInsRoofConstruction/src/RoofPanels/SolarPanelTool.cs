@@ -186,7 +186,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
             }
 
             // Error reporting during this insertion may add layout objects
-            var viewBlockRequiredChanged = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+            var viewBlockRequiredChanged = document.DisableAllViewMans(ViewManEnableToggleFlags.eViewBlockRequired);
             // View managers stay disabled for the whole insertion and are re-enabled in the
             // finally block only if this call disabled them.
             try

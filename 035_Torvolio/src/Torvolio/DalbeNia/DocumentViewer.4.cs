@@ -717,7 +717,7 @@ namespace Torvolio.DalbeNia
 				{
 					// View managers are disabled during the update and put back to the state
 					// DisableAllViewMans returned. Views update only when the dialog ends with OK.
-					bool wasEnabled = a.Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+					bool wasEnabled = a.Document.DisableAllViewMans(ViewManEnableToggleFlags.ToggleViewMans);
 					a.Document.UpdateAllViews(ViewUpdateReason.PropertiesChanged, CyCore.Application.ActiveViewMap);
 					a.Document.EnableAllViewMans(wasEnabled);
 				}

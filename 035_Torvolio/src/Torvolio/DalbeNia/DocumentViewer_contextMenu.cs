@@ -239,7 +239,7 @@ namespace Torvolio.DalbeNia
                     // Refreshes are suspended while the story is added. Afterwards the values
                     // edited in the dialog are copied into the transfer properties, because the
                     // dialog edited storyProps and not transferProps.StoryProps.
-                    bool viewMansDisabled = (building).Document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+                    bool viewMansDisabled = (building).Document.DisableAllViewMans(ViewManEnableToggleFlags.CauseRefresh);
                     (transferProps.StoryProps).CopyValuesFrom((storyProps));
                     building.AddStory(transferProps);
                     foreach (global::Torvolio.CyCore.IView view in (building).Document.Views)
