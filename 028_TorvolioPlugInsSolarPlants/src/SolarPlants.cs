@@ -198,10 +198,10 @@ namespace Torvolio.PlugIns.SolarPlants
             }
 
             PlugInMenuEntry configMenu = new PlugInMenuEntry(this, Strings.mnuViewSolarWidget, MenuCategories.View,
-                SubMenuCategories.ViewOther, SolarView_Click)
+                SubMenuCategories.Views, SolarView_Click)
             {
                 IsCheckable = true,
-                Activate = MenuEntryActivation.Active
+                Activate = MenuEntryActivation.ButtonClick
             };
             plugInHost.MenuAddEntry(configMenu);
             SolarWidgetEntryKey = configMenu.Key;

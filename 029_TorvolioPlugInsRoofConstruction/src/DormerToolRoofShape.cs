@@ -132,7 +132,7 @@ namespace Torvolio.PlugIns.RoofConstruction
           if (DialogResult.OK == dialog.ShowDialog(parent, obj))
           {
             // DISABLE
-            bool enabledLastState = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+            bool enabledLastState = document.DisableAllViewMans(ViewManEnableToggleFlags.Both);
             bool disabledClip = AECManager.DisableClipping();
 
             try
@@ -371,9 +371,9 @@ namespace Torvolio.PlugIns.RoofConstruction
           {
             // The old cursor must be erased before its shape changes, or stale geometry stays on
             // screen.
-            this.UpdateAllViews(ViewUpdateReason.ClearCursor);
+            this.UpdateAllViews(ViewUpdateReason.CursorErase);
             curDorm.UpdateCursor();
-            this.UpdateAllViews(ViewUpdateReason.DrawCursor);
+            this.UpdateAllViews(ViewUpdateReason.CursorDraw);
           }
         }
         return Tool.Result.OK;

@@ -344,9 +344,9 @@ namespace Torvolio.PlugIns.RoofConstruction
 			plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseDormerShape), BaseDormer.WallSubType(WallLocation.Left), false));
 			plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseDormerShape), BaseDormer.WallSubType(WallLocation.Right), false));
 			BaseProperties.AddingDialogPages += RoofConstruction.Properties_AddingDialogPages;
-			PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("menuTimberList"), MenuCategories.Output, SubMenuCategories.OutputLists, new MenuEntryEventHandler(this.OnTimberListClick), -1, null)
+			PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("menuTimberList"), MenuCategories.Output, SubMenuCategories.ResultsColored, new MenuEntryEventHandler(this.OnTimberListClick), -1, null)
 			{
-				Activate = MenuEntryActivation.Active
+				Activate = MenuEntryActivation.StaticAndDynamic
 			};
 			plugInHost.MenuAddEntry(plugInMenuEntry);
 			// These specialized tool types are set only if the host knows the file type category;
@@ -897,7 +897,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 			BFoil activeFoil = a_iView.ActiveFoil;
 			try
 			{
-				flag = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+				flag = document.DisableAllViewMans(ViewManEnableToggleFlags.Layout);
 				XMLRoofImport xmlroofImport = new XMLRoofImport(a_iView.Document, a_iView.ActiveFoil);
 				if (xmlroofImport.OpenAndCreate())
 				{

@@ -394,7 +394,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                                                 var reshapeable = baseObject3 as IReshapeable;
                                                 var flag6 = reshapeable != null;
                                                 // Objects that refuse translation are never picked.
-                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Move))
+                                                if (flag6 && reshapeable.IsModifiableBy(ReshapeModifications.Translation))
                                                 {
                                                     var geometricData = reshapeable.GeometricData;
                                                     var flag7 = geometricData != null;
@@ -492,11 +492,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             else
             {
-                UpdateAllViews(ViewUpdateReason.ChangeInView);
+                UpdateAllViews(ViewUpdateReason.urName);
                 // The new cursor gets the reference point and the lowest level found when picking.
                 var extendBuildingCursor = new ExtendBuildingCursor(this, Points[3], minLevel);
                 cursor = extendBuildingCursor;
-                UpdateAllViews(ViewUpdateReason.InvalidateView);
+                UpdateAllViews(ViewUpdateReason.urAll);
             }
         }
 

@@ -101,13 +101,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             // Views are refreshed before the check, so they update even when the click is outside
             // a ceiling.
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.ForeignDocument);
             if (insertionCeiling == null)
             {
                 return Result.Success;
             }
 
-            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool viewManagersDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Interface);
 
             try
             {

@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         {
             base.OnDeactivate(result);
 
-            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            UpdateAllViews(ViewUpdateReason.ShowingToolCursor);
             HighlightWalls(false);
         }
 
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (wallDirection == null || !wallDirection.NearEqual(newDir))
             {
                 wallDirection = newDir;
-                UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+                UpdateAllViews(ViewUpdateReason.ShowingToolBaseScreenLinesDirect);
             }
 
             return Result.InProgress;
@@ -286,7 +286,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 if (wallDirection == null || !wallDirection.NearEqual(newDir))
                     wallDirection = newDir;
             }
-            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            UpdateAllViews(ViewUpdateReason.ShowingToolBaseScreenLinesDirect);
         }
 
         private void DoExtendWall()
@@ -295,7 +295,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             if (wallPoint2 == null)
                 return;
 
-            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.External);
 
             try
             {
@@ -358,7 +358,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void HighlightWalls(bool state)
         {
-            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+            bool restore = document.DisableAllViewMans(ViewManEnableToggleFlags.External);
             try
             {
                 foreach (BaseWall baseWall in allWalls)
@@ -383,7 +383,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void UpdateCursor()
         {
-            UpdateAllViews(ViewUpdateReason.ReplaceCursor);
+            UpdateAllViews(ViewUpdateReason.ShowingToolCursor);
             if (wall == null)
             {
                 // Without a chosen wall the plain picking cursor is used.

@@ -451,7 +451,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				{
 					UpdateCurrentFields(viewMap, pt.X, pt.Y);
 					UpdateSnapInfo();
-                    viewMap.UpdateView(ViewUpdateReason.InvalidateView, viewMap);
+                    viewMap.UpdateView(ViewUpdateReason.REPAINT_ALL, viewMap);
                     DrawCursor(vm2d.ViewControl.CreateGraphics(), viewMap, this.CurrentPoint);
 				}
 			}
@@ -520,7 +520,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		protected virtual void CreateWallAndInsert(Vector3 point)
 		{
 			BaseWall baseWall = null;
-			bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.None);
+			bool flag = document.DisableAllViewMans(ViewManEnableToggleFlags.RENDER_VIEWMAN);
 			try
 			{
 				double z = StartPoint.z;
@@ -652,7 +652,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 
         private void RebuildNewCursor()
         {
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.REPAINT_ALL);
             WallCursor wallCursor = cursor as WallCursor;
             if (wallCursor != null)
             {

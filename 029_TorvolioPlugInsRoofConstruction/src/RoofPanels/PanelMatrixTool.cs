@@ -318,10 +318,10 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
         /// </summary>
         internal void UpdateAllViews()
         {
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.Modified);
             UpdateCursor(null);
             UpdateCursor3D();
-            UpdateAllViews(ViewUpdateReason.InvalidateView);
+            UpdateAllViews(ViewUpdateReason.Options);
         }
 
         public override Result Finish(bool aborted)
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 
             // Redraws are held back during the batch insert. The finally block re-enables them
             // only if this call disabled them.
-            bool enableViewMan = document.DisableAllViewMans(ViewManEnableToggleFlags.AccumulateUpdates);
+            bool enableViewMan = document.DisableAllViewMans(ViewManEnableToggleFlags.RedrawViews);
             try
             {
                 // The roof is taken out of the views while children are added, and put back after

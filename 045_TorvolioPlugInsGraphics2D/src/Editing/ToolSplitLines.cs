@@ -102,7 +102,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			UpdateAllViews(ViewUpdateReason.ChangeInView);
+			UpdateAllViews(ViewUpdateReason.Update);
 			currentPoint = point;
 
 			CursorSplitLines cur = cursor as CursorSplitLines;
@@ -391,7 +391,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 			if(resultingList.Count == 0)
 				return;
 
-			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.Geometric);
+			bool wasDisabled = document.DisableAllViewMans(ViewManEnableToggleFlags.Tools | ViewManEnableToggleFlags.SnapPoints);
 			try
 			{
 				BaseLine line = sourceObj as BaseLine;

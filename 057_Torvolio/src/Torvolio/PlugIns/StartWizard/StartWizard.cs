@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.StartWizard
             // Add the menu.
 
             PlugInMenuEntry plugInMenuEntry = new PlugInMenuEntry(this, ResourceHelper.GetString("strProjectWizard"),
-                MenuCategories.File, SubMenuCategories.FileNew, OnMenuEntryStartWizard, -1, null);
+                MenuCategories.Desk3D, SubMenuCategories.Planwork, OnMenuEntryStartWizard, -1, null);
             
             // Index 1 places the entry within the Planwork submenu.
             plugInMenuEntry.EntryIndex = 1;
@@ -693,7 +693,7 @@ namespace Torvolio.PlugIns.StartWizard
                 // The returned flag records whether view managers were enabled, so they are only
                 // re-enabled below if this call disabled them.
                 bool isViewManDisabled = doc.DisableAllViewMans(
-                   ViewManEnableToggleFlags.None);
+                   ViewManEnableToggleFlags.CheckIfEnabled);
 
                 // first story
 
