@@ -240,13 +240,13 @@ namespace Torvolio.PlugIns.StairConstruction
                 // or the two-points title if no tool was clicked yet.
                 switch (_StairMenuType)
                 {
-                    case eStairMenuType.StraightStairCase:
+                    case eStairMenuType.StairMenu2Points:
                         e.PageDialog.Text = ResourceHelper.GetString("StairConObjectHow1");
                         break;
-                    case eStairMenuType.AngleStairCase:
+                    case eStairMenuType.StairMenuPolyward:
                         e.PageDialog.Text = ResourceHelper.GetString("StairConObjectHow2");
                         break;
-                    case eStairMenuType.LandingStairCase:
+                    case eStairMenuType.StairMenuLanding:
                         e.PageDialog.Text = ResourceHelper.GetString("StairConObjectHow3");
                         break;
                 }
@@ -322,7 +322,7 @@ namespace Torvolio.PlugIns.StairConstruction
         /// This is shared across all instances and set by the click handlers. It exists only to
         /// carry the chosen drawing mode over to the dialog pages.
         /// </summary>
-        private static eStairMenuType _StairMenuType = eStairMenuType.StraightStairCase;
+        private static eStairMenuType _StairMenuType = eStairMenuType.StairMenu2Points;
         /// <summary>
         /// The image list is static, so constructing the plug-in again clears it and refills it.
         /// The image index fields are static too and are overwritten each time.
@@ -345,7 +345,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 Trace.WriteLine(" > Menuklick: Stair 2 Points");
                 // The mode must be stored before the tool is pushed, because the tool may open the
                 // properties dialog, which reads it.
-                _StairMenuType = eStairMenuType.StraightStairCase;
+                _StairMenuType = eStairMenuType.StairMenu2Points;
                 Tool newTool = new StairTool(view.Document,
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextStair2Points"),
@@ -364,7 +364,7 @@ namespace Torvolio.PlugIns.StairConstruction
             if (view != null && view.IsGraphicView && view.Document != null)
             {
                 Trace.WriteLine(" > Menuklick: polygonal Stair");
-                _StairMenuType = eStairMenuType.AngleStairCase;
+                _StairMenuType = eStairMenuType.StairMenuPolyward;
                 Tool newTool = new StairTool(view.Document,
                                                 view.ActiveFoil,
                                                 ResourceHelper.GetString("strUndoTextPolygonalStairs"),
@@ -382,7 +382,7 @@ namespace Torvolio.PlugIns.StairConstruction
             if (view != null && view.IsGraphicView && view.Document != null)
             {
                 Trace.WriteLine(" > Menuklick: landing Stair");
-                _StairMenuType = eStairMenuType.LandingStairCase;
+                _StairMenuType = eStairMenuType.StairMenuLanding;
                 // Landing stairs use a separate tool class, but they reuse the cursor type of
                 // StairTool.
                 Tool newTool = new StairLandingTool(view.Document,

@@ -223,14 +223,14 @@ namespace Torvolio.PlugIns.StairConstruction
                 this.rdoNewelCreate.Checked = this.banister.Newel;
 				// One width box serves both shapes. For a round newel it shows NewelDiameter,
 				// otherwise NewelWidth.
-				if ( this.banister.Newelform == eNewelNStaves.Round )
+				if ( this.banister.Newelform == eNewelNStaves.eNsCylinder )
 					this.numNewelWidth.Value = this.banister.NewelDiameter;
 				else
 					this.numNewelWidth.Value = this.banister.NewelWidth;
 				this.numNewelThickness.Value = this.banister.NewelThickness;
 
 				this.rdoStavesCreate.Checked = this.banister.Staves;
-				if ( this.banister.Stavesform == eNewelNStaves.Round )
+				if ( this.banister.Stavesform == eNewelNStaves.eNsCylinder )
 					this.numStavesWidth.Value = this.banister.StavesDiameter;
 				else
 					this.numStavesWidth.Value = this.banister.StavesWidth;
@@ -369,31 +369,31 @@ namespace Torvolio.PlugIns.StairConstruction
 		{
 		    // After Items.Clear the index is -1. If the stored form matches no branch, the combo
 		    // stays unselected.
-		    if ( this.banister.Handrailform == eRailform.Type01 )
+		    if ( this.banister.Handrailform == eRailform.eRfType1 )
 			    this.cboHandrailform.SelectedIndex = 0;
-		    else if ( this.banister.Handrailform == eRailform.Type02 )
+		    else if ( this.banister.Handrailform == eRailform.eRfType2 )
 			    this.cboHandrailform.SelectedIndex = 1;
-		    else if ( this.banister.Handrailform == eRailform.Type03 )
+		    else if ( this.banister.Handrailform == eRailform.eRfType3 )
     			this.cboHandrailform.SelectedIndex = 2;
 
             // Only Type1 and Type2 are mapped for the lower rail, matching its two list entries.
-            if (this.banister.Foodrailform == eRailform.Type01)
+            if (this.banister.Foodrailform == eRailform.eRfType1)
                 this.cboFoodrailform.SelectedIndex = 0;
-            else if (this.banister.Foodrailform == eRailform.Type02)
+            else if (this.banister.Foodrailform == eRailform.eRfType2)
                 this.cboFoodrailform.SelectedIndex = 1;
 
-            if ( this.banister.Newelform == eNewelNStaves.Round )
+            if ( this.banister.Newelform == eNewelNStaves.eNsCylinder )
 			    this.cboNewel.SelectedIndex = 0;
-		    else if ( this.banister.Newelform == eNewelNStaves.Square )
+		    else if ( this.banister.Newelform == eNewelNStaves.eNsSquare )
 			    this.cboNewel.SelectedIndex = 1;
-		    else if ( this.banister.Newelform == eNewelNStaves.Freeform )
+		    else if ( this.banister.Newelform == eNewelNStaves.eNsFreeForm )
 			    this.cboNewel.SelectedIndex = 2;
 
-            if (this.banister.Stavesform == eNewelNStaves.Round)
+            if (this.banister.Stavesform == eNewelNStaves.eNsCylinder)
                 this.cboStaves.SelectedIndex = 0;
-            else if (this.banister.Stavesform == eNewelNStaves.Square)
+            else if (this.banister.Stavesform == eNewelNStaves.eNsSquare)
                 this.cboStaves.SelectedIndex = 1;
-            else if (this.banister.Stavesform == eNewelNStaves.Freeform)
+            else if (this.banister.Stavesform == eNewelNStaves.eNsFreeForm)
                 this.cboStaves.SelectedIndex = 2;
 		}
 
@@ -405,31 +405,31 @@ namespace Torvolio.PlugIns.StairConstruction
             this.banister.Handrail = true;
 		    // An index of -1 matches no branch, so the stored form stays unchanged.
 		    if ( this.cboHandrailform.SelectedIndex == 0 )
-				this.banister.Handrailform = eRailform.Type01;
+				this.banister.Handrailform = eRailform.eRfType1;
 			else if ( this.cboHandrailform.SelectedIndex == 1 )
-				this.banister.Handrailform = eRailform.Type02;
+				this.banister.Handrailform = eRailform.eRfType2;
 			else if ( this.cboHandrailform.SelectedIndex == 2 )
-				this.banister.Handrailform = eRailform.Type03;
+				this.banister.Handrailform = eRailform.eRfType3;
 
             if (this.cboNewel.SelectedIndex == 0)
-			    this.banister.Newelform = eNewelNStaves.Round;
+			    this.banister.Newelform = eNewelNStaves.eNsCylinder;
 		    else if ( this.cboNewel.SelectedIndex == 1 )
-			    this.banister.Newelform = eNewelNStaves.Square;
+			    this.banister.Newelform = eNewelNStaves.eNsSquare;
 		    else if ( this.cboNewel.SelectedIndex == 2 )
-			    this.banister.Newelform = eNewelNStaves.Freeform;
+			    this.banister.Newelform = eNewelNStaves.eNsFreeForm;
 
             if (this.cboStaves.SelectedIndex == 0)
-                this.banister.Stavesform = eNewelNStaves.Round;
+                this.banister.Stavesform = eNewelNStaves.eNsCylinder;
             else if (this.cboStaves.SelectedIndex == 1)
-                this.banister.Stavesform = eNewelNStaves.Square;
+                this.banister.Stavesform = eNewelNStaves.eNsSquare;
             else if (this.cboStaves.SelectedIndex == 2)
-                this.banister.Stavesform = eNewelNStaves.Freeform;
+                this.banister.Stavesform = eNewelNStaves.eNsFreeForm;
 
             this.banister.Foodrail = true;
             if (this.cboFoodrailform.SelectedIndex == 0)
-                this.banister.Foodrailform = eRailform.Type01;
+                this.banister.Foodrailform = eRailform.eRfType1;
             else if (this.cboFoodrailform.SelectedIndex == 1)
-                this.banister.Foodrailform = eRailform.Type02;
+                this.banister.Foodrailform = eRailform.eRfType2;
 		}
 		
 		/// <summary>

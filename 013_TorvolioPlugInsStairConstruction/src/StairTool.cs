@@ -131,9 +131,9 @@ namespace Torvolio.PlugIns.StairConstruction
             // Cycles the stair side through the enum values from the first up to the last, then
             // wraps back to the first.
             this.side += 1;
-            if (this.side > eStairSide.Right)
+            if (this.side > eStairSide.MIDDLE)
             {
-                this.side = eStairSide.Center;
+                this.side = eStairSide.RIGHT;
             }
         }
 

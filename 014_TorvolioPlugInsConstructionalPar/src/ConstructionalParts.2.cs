@@ -424,8 +424,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             // Support property pages are keyed by SupportType, not by the index used for
             // AttachToBaseObjectType.
-            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.Elliptical));
-            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.Rectangular));
+            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.elliptical));
+            plugInHost.RegisterBasePropertiesObject(new BaseSupportProperties(SupportType.rectangle));
 
             ToolsData xSupportHow1 = new ToolsData(ResourceHelper.GetGuid("SupportHowFree"));
             xSupportHow1.ToolType = ToolsData.TypeOfTool.SpecializedTool;
@@ -765,8 +765,8 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
             // Single foundations and base slabs share BaseLayoutProperties for BaseFoundation
             // index 0. Strip foundations use their own type with index 10.
-            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.Foundation, false));
-            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.BasePlate, false));
+            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.SingleFoundation, false));
+            plugInHost.RegisterBasePropertiesObject(new BaseFoundationProperties(FoundationType.BaseSlab, false));
             plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseFoundation), 0, false));
             plugInHost.RegisterBasePropertiesObject(new BaseStripFoundationProperties(typeof(BaseStripFoundation), 10, false));
             plugInHost.RegisterBasePropertiesObject(new BaseLayoutProperties(typeof(BaseStripFoundation), 10, false));

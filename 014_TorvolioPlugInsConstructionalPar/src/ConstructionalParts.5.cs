@@ -201,7 +201,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
           wall.LayoutProps.CopyValuesFrom(source.LayoutProps);
           // Uses 1 when there is no centre-line adjustment or the wall is not an outer wall;
           // otherwise Outside gives 2 and any other adjustment gives 0.
-          wall.Props.RelatedWallSide = adjustment == CenterlineAdjustmentType.Axis || !wall.IsOuterWall()
+          wall.Props.RelatedWallSide = adjustment == CenterlineAdjustmentType.None || !wall.IsOuterWall()
                                          ? 1
                                          : adjustment == CenterlineAdjustmentType.Outside ? 2 : 0;
           wall.Thickness = source.Thickness;

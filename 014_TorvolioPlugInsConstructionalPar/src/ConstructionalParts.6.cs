@@ -96,7 +96,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                                 // Within the 0 to 6 range, DivideRoomWall gets its own page. Every
                                 // other wall type in that range gets the general
                                 // WallPropertiesPage.
-                                if (baseWallProperties2.WallType == WallType.DivideRoom)
+                                if (baseWallProperties2.WallType == WallType.DivideRoomWall)
                                 {
                                     var dormerWallPropertyPage = new DivideRoomWallPropertyPage();
                                     dormerWallPropertyPage.SetDataReference(baseWallProperties2);
@@ -172,7 +172,7 @@ namespace Torvolio.PlugIns.ConstructionalParts
                                 // Only SupportType.Rect gets the rectangle icons. Every other
                                 // support type, including values added later, falls to the ellipse
                                 // icons.
-                                if (baseSupportProperties.SupportType == SupportType.Rectangular)
+                                if (baseSupportProperties.SupportType == SupportType.Rect)
                                 {
                                     supportPropertyPage.TreeImage = ResourceHelper.LoadBitmap("imgSupportRect16");
                                     supportPropertyPage.ListImage = ResourceHelper.LoadBitmap("imgSupportRect32");

@@ -968,7 +968,7 @@ namespace Torvolio.PlugIns.SolarPlants
                     // Indices beyond the grid are skipped. Any exception while writing a cell is
                     // swallowed, so one bad entry does not stop the rest.
                     if (indizies[0] < mountingGrid.GetLength(0) && indizies[1] < mountingGrid.GetLength(1))
-                        mountingGrid[indizies[0], indizies[1]] = Torvolio.CaltaRa.Elements.RoofPanels.MountingGridFieldFlags.AutoNoElement;
+                        mountingGrid[indizies[0], indizies[1]] = Torvolio.CaltaRa.Elements.RoofPanels.MountingGridFieldFlags.AllyByRule;
                 }
                 catch { }
             }

@@ -168,8 +168,8 @@ namespace Torvolio.PlugIns.SolarPlants
                             // plants of any other type.
                             if ((solar == null || solar.SolarPanelProps == null) &&
                                 (solarPlant == null || solarPlant.PanelProps == null) ||
-                                (solar != null && solar.SolarPanelProps != null && solar.SolarPanelProps.PanelType != BaseRoofPanelProperties.RoofPanelType.SolarModule) ||
-                                (solarPlant != null && solarPlant.PanelProps != null && solarPlant.PanelProps.PanelType != BaseRoofPanelProperties.RoofPanelType.SolarModule)
+                                (solar != null && solar.SolarPanelProps != null && solar.SolarPanelProps.PanelType != BaseRoofPanelProperties.RoofPanelType.Standard) ||
+                                (solarPlant != null && solarPlant.PanelProps != null && solarPlant.PanelProps.PanelType != BaseRoofPanelProperties.RoofPanelType.Standard)
                                 )
                             {
                                 continue;

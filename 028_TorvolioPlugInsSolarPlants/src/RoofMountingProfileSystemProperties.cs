@@ -418,7 +418,7 @@ namespace Torvolio.PlugIns.SolarPlants
 				// SystemSettings.Module was checked for null at the start, so it is not null from
 				// here on.
 				panelProps.ObjectFile = SystemSettings.Module.ObjectFile;
-				panelProps.PanelType = BaseRoofPanelProperties.RoofPanelType.SolarModule;
+				panelProps.PanelType = BaseRoofPanelProperties.RoofPanelType.Standard;
 				panelProps.Height = (panelProps.Orientation == PanelOrientation.Landscape) ? SystemSettings.Module.Height : SystemSettings.Module.Length;
 				// Portrait uses the module height as width and landscape uses the length; Height
 				// is set the other way round.

@@ -56,7 +56,7 @@ namespace Torvolio.PlugIns.SolarPlants
                 plant.AutoValidateRoofCrease = false;
                 plant.SetParentRoof(roofCrease.ParentRoof);
                 plant.SetParentRoofCrease(roofCrease);
-                plant.PanelProps.Orientation = PanelOrientation.Landscape;
+                plant.PanelProps.Orientation = PanelOrientation.Landscape2;
                 mountingProps.CrossProfileDirection = Torvolio.PlugIns.SolarPlants.Plants.MountingDirection.None;
                 mountingProps.UpdateProperties(plant.PanelProps, plant.PlantProps, true);
                 // Only the first surface of the roof face is used, and its centre becomes the
@@ -71,17 +71,17 @@ namespace Torvolio.PlugIns.SolarPlants
                     plant.Transformation.RotateZ(plant.RefNormalRotationZ);
                     plant.Transformation.Move(boundingPoly.GetCenter());
 
-                    // With a given size the grid is CountX by CountY, and the UserNoElement flag is
+                    // With a given size the grid is CountX by CountY, and the IsSolarPanel flag is
                     // cleared from every cell in it, leaving only the cells set below flagged.
                     for (int i = 0; i < plantProps.CountX; i++)
                     {
                         for (int j = 0; j < plantProps.CountY; j++)
                         {
                             int cellValue = (int)plantProps.MountingGrid[i, j];
-                            if (FlagSet.AnyFlagsSet(cellValue, MountingGridFieldFlags.UserNoElement))
+                            if (FlagSet.AnyFlagsSet(cellValue, MountingGridFieldFlags.IsSolarPanel))
                             {
-                                // Remove UserNoElement flag from each cell
-                                FlagSet.RemoveFlag(ref cellValue, (int)MountingGridFieldFlags.UserNoElement);
+                                // Remove IsSolarPanel flag from each cell
+                                FlagSet.RemoveFlag(ref cellValue, (int)MountingGridFieldFlags.IsSolarPanel);
                                 plantProps.MountingGrid[i, j] = (MountingGridFieldFlags)cellValue;
                             }
                         }
@@ -90,12 +90,12 @@ namespace Torvolio.PlugIns.SolarPlants
                     if (numberOfModulesToRemove > 0)
                     {
                         // Grid cells from index (width - numberOfModulesToRemove) to the last
-                        // index in the first column get the UserNoElement flag back; with width 6
+                        // index in the first column get the IsSolarPanel flag back; with width 6
                         // and 2 to remove, cells [4,0] and [5,0] are flagged. A count above the
                         // grid width gives a negative start index and throws.
                         for (int i = plantProps.MountingGrid.GetLength(0) - numberOfModulesToRemove; i < plantProps.MountingGrid.GetLength(0); i++)
                         {
-                            plantProps.MountingGrid[i, 0] = MountingGridFieldFlags.UserNoElement;
+                            plantProps.MountingGrid[i, 0] = MountingGridFieldFlags.IsSolarPanel;
                         }
                     }
                 }

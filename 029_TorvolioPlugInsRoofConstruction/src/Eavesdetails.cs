@@ -140,12 +140,12 @@ namespace Torvolio.PlugIns.RoofConstruction
 			if (optHeadVisible.Checked)
 			{
 				ShowHead();
-				p_Cornice.Typ = ePrincipalCorniceType.nothing;
+				p_Cornice.Typ = ePrincipalCorniceType.Head;
 			}
 
 			if (optCornice1.Checked)
 			{
-				p_Cornice.Typ = ePrincipalCorniceType.Typ1;
+				p_Cornice.Typ = ePrincipalCorniceType.Cornice;
 
 				Vector2List vlCornice = new Vector2List();
 				vlCornice.Add(new Vector2(0.45, 0.35));
@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			if (optCornice2.Checked)
 			{
-				p_Cornice.Typ = ePrincipalCorniceType.Typ2;
+				p_Cornice.Typ = ePrincipalCorniceType.Cornice2;
 				UpdateSketches();
 
 				Vector2List vlCornice = new Vector2List();
@@ -181,7 +181,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			if (optCornice3.Checked)
 			{
-				p_Cornice.Typ = ePrincipalCorniceType.Typ3;
+				p_Cornice.Typ = ePrincipalCorniceType.Cornice3;
 				UpdateSketches();
 
 				Vector2List vlCornice = new Vector2List();
@@ -248,16 +248,16 @@ namespace Torvolio.PlugIns.RoofConstruction
 				// A type without a case here leaves the radio buttons as they were.
 				switch (cornice.Typ)
 				{
-					case ePrincipalCorniceType.nothing:
+					case ePrincipalCorniceType.Head:
 						optHeadVisible.Checked = true;
 						break;
-					case ePrincipalCorniceType.Typ1:
+					case ePrincipalCorniceType.Cornice:
 						optCornice1.Checked = true;
 						break;
-					case ePrincipalCorniceType.Typ2:
+					case ePrincipalCorniceType.Cornice2:
 						optCornice2.Checked = true;
 						break;
-					case ePrincipalCorniceType.Typ3:
+					case ePrincipalCorniceType.Cornice3:
 						optCornice3.Checked = true;
 						break;
 				}
@@ -284,8 +284,8 @@ namespace Torvolio.PlugIns.RoofConstruction
 					// Sparren wird am Gesims ausgeklinkt
 					rp.HeadDistance = rsProps.DefaultCrease.Cornice.Height - rsProps.DefaultCrease.Cornice.BoardWidth;
 					// The rafter tip is cut square to the rafter axis and notched at the cornice.
-					rp.CutType1 = eRafterCutType.eVertical;
-					rp.CutType2 = eRafterCutType.eHorizontal;
+					rp.CutType1 = eRafterCutType.TransverseToAxes;
+					rp.CutType2 = eRafterCutType.RebateNotch;
 				}
 
 				if (optCornice2.Checked) 
@@ -295,24 +295,24 @@ namespace Torvolio.PlugIns.RoofConstruction
 					if (optAngle.Checked) 
 					{
 						// Sparren wird unter Angabe eines Winkels geschnitten 
-						rp.CutType1 = eRafterCutType.eAngleGlobal;
+						rp.CutType1 = eRafterCutType.ByAngle;
 						rp.CutAngle1 = numSectionAngle.Value;
 					}
 					else
 					{
 						// Sparren wird senkrecht geschnitten
-						rp.CutType1 = eRafterCutType.eVertical;
+						rp.CutType1 = eRafterCutType.Vertical;
 					}
 					// Sparren wird nicht angeschnitten
-					rp.CutType2 = eRafterCutType.eNothing;
+					rp.CutType2 = eRafterCutType.NoCut;
 				}
 
 				if (optCornice3.Checked) 
 				{
 					// Sparren wird senkrecht geschnitten
-					rp.CutType1 = eRafterCutType.eVertical;
+					rp.CutType1 = eRafterCutType.Vertical;
 					// Sparren wird nicht angeschnitten
-					rp.CutType2 = eRafterCutType.eNothing;
+					rp.CutType2 = eRafterCutType.NoCut;
 				}
 
 				cornice.Height       = numHeight.Value;

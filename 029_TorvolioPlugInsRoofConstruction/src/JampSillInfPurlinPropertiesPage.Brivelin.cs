@@ -119,20 +119,20 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 					switch (jsip.VariableValue)
 					{
-						case JampSillVariable.SupportHeight_h:
+						case JampSillVariable.SupportHeight:
 							optSupportHeight.Checked = true;
 							break;
 
 						default:
-						case JampSillVariable.EavesHeight_d:
+						case JampSillVariable.EavesHeight:
 							optEavesHeight.Checked = true;
 							break;
 
-						case JampSillVariable.Distance_a:
+						case JampSillVariable.Distance:
 							optDistance.Checked = true;
 							break;
 
-						case JampSillVariable.DistancetoKerv_r:
+						case JampSillVariable.Wood:
 							optWood.Checked = true;
 							break;
 					}
@@ -150,22 +150,22 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 					if (optSupportHeight.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.SupportHeight_h;
+						jsip.VariableValue = JampSillVariable.SupportHeight;
 					}
 
 					if (optEavesHeight.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.EavesHeight_d;
+						jsip.VariableValue = JampSillVariable.EavesHeight;
 					}
 
 					if (optDistance.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.Distance_a;
+						jsip.VariableValue = JampSillVariable.Distance;
 					}
 
 					if (optWood.Checked == true)
 					{
-						jsip.VariableValue = JampSillVariable.DistancetoKerv_r;
+						jsip.VariableValue = JampSillVariable.Wood;
 					}
 					
 					result = UpdateDialogDataResult.DataValidated;
@@ -444,24 +444,24 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight_d:
+				case JampSillVariable.EavesHeight:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance_a:
+				case JampSillVariable.Distance:
 
 					numDistance.Value = jampProps.GetDistance();
 					jampProps.Distance_a = numDistance.Value;
 					break;
 
-				case JampSillVariable.DistancetoKerv_r:
+				case JampSillVariable.Wood:
 					numRightAngledWood.Value = jampProps.GetWood();
 					jampProps.DistKerf_r = numRightAngledWood.Value;
 					break;
 
 
 				default:
-				case JampSillVariable.SupportHeight_h:
+				case JampSillVariable.SupportHeight:
 					break;
 			}
 
@@ -484,19 +484,19 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight_d:
+				case JampSillVariable.EavesHeight:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance_a:
+				case JampSillVariable.Distance:
 					numDistance.Value = jampProps.GetDistance();
 					break;
 
-				case JampSillVariable.DistancetoKerv_r:
+				case JampSillVariable.Wood:
 					numRightAngledWood.Value = jampProps.GetWood();
 					break;
 
-				case JampSillVariable.SupportHeight_h:
+				case JampSillVariable.SupportHeight:
 					numSupportHeight.Value = jampProps.GetSupportheight();
 					break;
 			}
@@ -513,18 +513,18 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight_d:
+				case JampSillVariable.EavesHeight:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance_a:
+				case JampSillVariable.Distance:
 					numDistance.Value = jampProps.GetDistance();
 					break;
 
-				case JampSillVariable.DistancetoKerv_r:
+				case JampSillVariable.Wood:
 					break;
 
-				case JampSillVariable.SupportHeight_h:
+				case JampSillVariable.SupportHeight:
 					numSupportHeight.Value = jampProps.GetSupportheight();
 					break;
 			}
@@ -540,18 +540,18 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 			switch (jampProps.VariableValue)
 			{
-				case JampSillVariable.EavesHeight_d:
+				case JampSillVariable.EavesHeight:
 					jampProps.ParentCrease.SetHeight(jampProps.GetEavesHeight());
 					break;
 
-				case JampSillVariable.Distance_a:
+				case JampSillVariable.Distance:
 					break;
 
-				case JampSillVariable.DistancetoKerv_r:
+				case JampSillVariable.Wood:
 					numRightAngledWood.Value = jampProps.GetWood();
 					break;
 
-				case JampSillVariable.SupportHeight_h:
+				case JampSillVariable.SupportHeight:
 					numSupportHeight.Value = jampProps.GetSupportheight();
 					break;
 			}

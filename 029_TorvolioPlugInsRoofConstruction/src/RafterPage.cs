@@ -105,34 +105,34 @@ namespace Torvolio.PlugIns.RoofConstruction
                 this.rafterProperties = (RafterProperties)defaultCrease.Rafter.Clone();
                 switch (this.rafterProperties.CutType1)
                 {
-                    case eRafterCutType.eVertical:
+                    case eRafterCutType.ect_Verticel:
                         this.optVertical.Checked = true;
                         break;
-                    case eRafterCutType.eHorizontal:
+                    case eRafterCutType.ect_Horizontal:
                         this.optHorizontal.Checked = true;
                         break;
-                    case eRafterCutType.eAngleGlobal:
+                    case eRafterCutType.ect_Angle:
                         this.optAngle.Checked = true;
                         break;
-                    case eRafterCutType.eRightAngled:
+                    case eRafterCutType.ect_RightAngle:
                         this.optRightAngled.Checked = true;
                         break;
                 }
                 switch (this.rafterProperties.CutType2)
                 {
-                    case eRafterCutType.eNothing:
+                    case eRafterCutType.ect_None:
                         this.chkSectionTwo.Checked = false;
                         this.grpSectionTwo.Enabled = false;
                         break;
-                    case eRafterCutType.eHorizontal:
+                    case eRafterCutType.ect_Horizontal:
                         this.chkSectionTwo.Checked = true;
                         this.optSectTwoHoriz.Checked = true;
                         break;
-                    case eRafterCutType.eAngleLocal:
+                    case eRafterCutType.ect_AngleOfProjectedUpperEdge:
                         this.chkSectionTwo.Checked = true;
                         this.optSectionAngle.Checked = true;
                         break;
-                    case eRafterCutType.eRightAngled:
+                    case eRafterCutType.ect_RightAngle:
                         this.chkSectionTwo.Checked = true;
                         this.optRightAngled.Checked = true;
                         break;
@@ -152,9 +152,9 @@ namespace Torvolio.PlugIns.RoofConstruction
                 // A horizontal first cut allows no second section. The second cut is forced to
                 // none, and the checkbox and group are cleared so the controls match the stored
                 // value.
-                if (this.rafterProperties.CutType1 == eRafterCutType.eHorizontal)
+                if (this.rafterProperties.CutType1 == eRafterCutType.ect_Horizontal)
                 {
-                    this.rafterProperties.CutType2 = eRafterCutType.eNothing;
+                    this.rafterProperties.CutType2 = eRafterCutType.ect_None;
                     this.chkSectionTwo.Checked = false;
                     this.grpSectionTwo.Enabled = false;
                 }
@@ -213,21 +213,21 @@ namespace Torvolio.PlugIns.RoofConstruction
         {
             if (this.optVertical.Checked)
             {
-                return eRafterCutType.eVertical;
+                return eRafterCutType.ect_Verticel;
             }
             if (this.optHorizontal.Checked)
             {
-                return eRafterCutType.eHorizontal;
+                return eRafterCutType.ect_Horizontal;
             }
             if (this.optAngle.Checked)
             {
-                return eRafterCutType.eAngleGlobal;
+                return eRafterCutType.ect_Angle;
             }
             if (this.optRightAngled.Checked)
             {
-                return eRafterCutType.eRightAngled;
+                return eRafterCutType.ect_RightAngle;
             }
-            return eRafterCutType.eNothing;
+            return eRafterCutType.ect_None;
         }
 
         /// <summary>
@@ -238,21 +238,21 @@ namespace Torvolio.PlugIns.RoofConstruction
         {
             if (!this.grpSectionTwo.Enabled || !this.chkSectionTwo.Checked)
             {
-                return eRafterCutType.eNothing;
+                return eRafterCutType.ect_None;
             }
             if (this.optSectTwoHoriz.Checked)
             {
-                return eRafterCutType.eHorizontal;
+                return eRafterCutType.ect_Horizontal;
             }
             if (this.optSectionAngle.Checked)
             {
-                return eRafterCutType.eAngleLocal;
+                return eRafterCutType.ect_AngleOfProjectedUpperEdge;
             }
             if (this.optRightAngled.Checked)
             {
-                return eRafterCutType.eRightAngled;
+                return eRafterCutType.ect_RightAngle;
             }
-            return eRafterCutType.eNothing;
+            return eRafterCutType.ect_None;
         }
 
         private void InitializeComponent()
@@ -458,9 +458,9 @@ namespace Torvolio.PlugIns.RoofConstruction
             {
                 // The angle measurement is shown only when there is no second cut. A second cut
                 // moves the relevant corner away from point 0.
-                case eRafterCutType.eRightAngled:
+                case eRafterCutType.ect_RightAngle:
                     {
-                        if (props.CutType2 == eRafterCutType.eNothing)
+                        if (props.CutType2 == eRafterCutType.ect_None)
                         {
                             // A right-angled cut lies at pitch minus 90 degrees. For example, a 30
                             // degree pitch gives -60 degrees.
@@ -470,7 +470,7 @@ namespace Torvolio.PlugIns.RoofConstruction
                         }
                         break;
                     }
-                case eRafterCutType.eVertical:
+                case eRafterCutType.ect_Verticel:
                     {
                         // Points 0 and 1 span the head cut, so this measures the length of the
                         // plumb or level face.
@@ -478,15 +478,15 @@ namespace Torvolio.PlugIns.RoofConstruction
                         this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
                         break;
                     }
-                case eRafterCutType.eHorizontal:
+                case eRafterCutType.ect_Horizontal:
                     {
                         sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[0], poly[1]), 25);
                         this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
                         break;
                     }
-                case eRafterCutType.eAngleGlobal:
+                case eRafterCutType.ect_Angle:
                     {
-                        if (props.CutType2 == eRafterCutType.eNothing)
+                        if (props.CutType2 == eRafterCutType.ect_None)
                         {
                             // The angle is negated to match the downward head direction used in
                             // CreateRafterPoly.
@@ -498,9 +498,9 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             switch (props.CutType2)
             {
-                case eRafterCutType.eHorizontal:
+                case eRafterCutType.ect_Horizontal:
                     {
-                        if (props.CutType1 != eRafterCutType.eHorizontal)
+                        if (props.CutType1 != eRafterCutType.ect_Horizontal)
                         {
                             // Points 1 and 2 are the ends of the second section when one exists.
                             sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[1], poly[2]), 25);
@@ -508,21 +508,21 @@ namespace Torvolio.PlugIns.RoofConstruction
                         }
                         break;
                     }
-                case eRafterCutType.eAngleLocal:
+                case eRafterCutType.ect_AngleOfProjectedUpperEdge:
                     {
                         sketchMeasureLength = new SketchMeasureLength(this.sketchDynamic, new Line2(poly[1], poly[2]), 25);
                         this.sketchDynamic.AddPrimitive(sketchMeasureLength, this.sketchDynamic);
                         break;
                     }
-                case eRafterCutType.eNothing:
+                case eRafterCutType.ect_None:
                     {
                         break;
                     }
-                case eRafterCutType.eRightAngled:
+                case eRafterCutType.ect_RightAngle:
                     {
                         break;
                     }
-                case eRafterCutType.eVertical:
+                case eRafterCutType.ect_Verticel:
                     {
                         break;
                     }
@@ -562,16 +562,16 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             switch (props.CutType1)
             {
-                case eRafterCutType.eRightAngled:
+                case eRafterCutType.ect_RightAngle:
                     headAngle = Util.RadiansToDegrees(crease.Pitch) - 90.0;
                     break;
-                case eRafterCutType.eVertical:
+                case eRafterCutType.ect_Verticel:
                     headAngle = -90.0;
                     break;
-                case eRafterCutType.eHorizontal:
+                case eRafterCutType.ect_Horizontal:
                     headAngle = 0.0;
                     break;
-                case eRafterCutType.eAngleGlobal:
+                case eRafterCutType.ect_Angle:
                     // The angle comes from the crease's own rafter, not from props, and is negated
                     // so the cut runs downward.
                     headAngle = -Util.RadiansToDegrees(crease.Rafter.CutAngle1);
@@ -616,7 +616,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             bool notchAtPurlin = false;
             // The lower edge is notched only for the first crease of a section whose lower purlin
             // is suppressed, and only when the rafter is deeper than the purlin's plumb distance.
-            if (inferiorPurlin.LocationType == ePurlinLocationType.eRotatedLocal && purlinNotch > 0.0001 && creaseIndex == 0)
+            if (inferiorPurlin.LocationType == ePurlinLocationType.plt_Suppressed && purlinNotch > 0.0001 && creaseIndex == 0)
             {
                 notchAtPurlin = true;
             }
@@ -629,9 +629,9 @@ namespace Torvolio.PlugIns.RoofConstruction
             // second section still fits.
             double headOffset = -upperEdge.GetDistanceTo(headPoint);
             headOffset /= 100.0;
-            if (crease.Rafter.CutType2 != eRafterCutType.eNothing && crease.Rafter.CutType1 != eRafterCutType.eHorizontal && crease.Rafter.Height - headOffset > 0.001)
+            if (crease.Rafter.CutType2 != eRafterCutType.ect_None && crease.Rafter.CutType1 != eRafterCutType.ect_Horizontal && crease.Rafter.Height - headOffset > 0.001)
             {
-                if (crease.Rafter.CutType2 == eRafterCutType.eHorizontal)
+                if (crease.Rafter.CutType2 == eRafterCutType.ect_Horizontal)
                 {
                     sectionTwoAngle = 0.0;
                 }
@@ -700,7 +700,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             }
             // The ridge type is always reset to normal here. Building a preview therefore writes
             // to the crease.
-            crease.RafterRidgeType = eRafterRidgeType.eVertial;
+            crease.RafterRidgeType = eRafterRidgeType.rrt_Normal;
             // The ridge cut is plumb, 0.25 to the right of the origin, moved left by the ridge cut
             // projection.
             double ridgeX = originX + 0.25 - crease.RafterRidgeCutProjection;

@@ -573,7 +573,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					dormerMainPage.Text = ResourceHelper.GetString("DormerTriangle");
 					RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 					{
-						RoofSectionType.DormerTriangleWing
+						RoofSectionType.Triangle
 					};
 					RoofConstruction.DormerShowPage1(a, e, a_rstAcceptUR, null, 0);
 					DormerTrianglePage dormerTrianglePage = new DormerTrianglePage();
@@ -600,7 +600,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 					dormerMainPage.Text = ResourceHelper.GetString("DormerArc");
 					RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 					{
-						RoofSectionType.DormerTriangleWing
+						RoofSectionType.Triangle
 					};
 					RoofConstruction.DormerShowPage1(a, e, a_rstAcceptUR, null, 0);
 					DormerArcPage dormerArcPage = new DormerArcPage();
@@ -635,7 +635,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 						RoofSectionType[] a_rstAcceptN = new RoofSectionType[1];
 						RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 						{
-							RoofSectionType.DormerTriangleWing
+							RoofSectionType.Triangle
 						};
 						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
 						break;
@@ -644,13 +644,13 @@ namespace Torvolio.PlugIns.RoofConstruction
 					{
 						RoofSectionType[] a_rstAcceptN = new RoofSectionType[]
 						{
-							RoofSectionType.DormerTriangleWing,
-							RoofSectionType.Hipped
+							RoofSectionType.Triangle,
+							RoofSectionType.Quad
 						};
 						RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 						{
-							RoofSectionType.Hipped,
-							RoofSectionType.Hipped
+							RoofSectionType.Quad,
+							RoofSectionType.Quad2
 						};
 						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
 						break;
@@ -659,15 +659,15 @@ namespace Torvolio.PlugIns.RoofConstruction
 					{
 						RoofSectionType[] a_rstAcceptN = new RoofSectionType[]
 						{
-							RoofSectionType.DormerTriangleWing,
-							RoofSectionType.Hipped,
-							RoofSectionType.DormerTrapezWing,
-							RoofSectionType.Hipped
+							RoofSectionType.Triangle,
+							RoofSectionType.Quad,
+							RoofSectionType.Trapez,
+							RoofSectionType.Quad2
 						};
 						RoofSectionType[] a_rstAcceptUR = new RoofSectionType[]
 						{
-							RoofSectionType.Hipped,
-							RoofSectionType.Hipped
+							RoofSectionType.Quad,
+							RoofSectionType.Quad2
 						};
 						RoofConstruction.DormerShowPage1(a, e, a_rstAcceptN, a_rstAcceptUR, num);
 						break;

@@ -272,7 +272,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             this.numHeight.Enabled = true;
             // A MonoPitchReverse section always gets pitch and height disabled. Every other type
             // re-enables them on each call.
-            if(dat.RoofSections[sIdx].Type == RoofSectionType.GableEnd)
+            if(dat.RoofSections[sIdx].Type == RoofSectionType.MonoPitchReverse)
             {
                 this.numPitch.Enabled = false;
                 this.numHeight.Enabled = false;

@@ -17,9 +17,9 @@ namespace Torvolio.PlugIns.RoofConstruction
         {
             base.Items.Clear();
             InitializeContent( new RoofSectionType[] { 
-                RoofSectionType.Hipped, RoofSectionType.Mansard, 
-                RoofSectionType.MansardEx, RoofSectionType.GableEnd,
-                RoofSectionType.HippedGableEnd, RoofSectionType.HippedGableEndWithHole } );
+                RoofSectionType.Roof, RoofSectionType.Flat, 
+                RoofSectionType.MonoPitch, RoofSectionType.MonoPitchReverse,
+                RoofSectionType.Gable, RoofSectionType.GableShed } );
         }
 
         /// <summary>

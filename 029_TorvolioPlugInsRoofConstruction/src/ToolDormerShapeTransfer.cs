@@ -257,7 +257,7 @@ namespace Torvolio.PlugIns.RoofConstruction
             basePropertiesCollList.AddRange(copiedLayoutProps);
             // Eyebrow, trapezoidal and hip dormers give no cursor preview on a section with more than one crease, and
             // a null result is returned.
-            if (pickedSection.RoofCreases.Count > 1 && (DormerProps.Typ == eDormerTypes.Eyebrow || DormerProps.Typ == eDormerTypes.Trapezoidal || DormerProps.Typ == eDormerTypes.Hip))
+            if (pickedSection.RoofCreases.Count > 1 && (DormerProps.Typ == eDormerTypes.A || DormerProps.Typ == eDormerTypes.B || DormerProps.Typ == eDormerTypes.Z))
             {
                 return null;
             }

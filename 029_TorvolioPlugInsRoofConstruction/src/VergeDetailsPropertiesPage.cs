@@ -147,10 +147,10 @@ namespace Torvolio.PlugIns.RoofConstruction
 				numDistanceRafterWall.Value = vdp.DistanceRafterWall;
 				switch (vdp.HeadType)
 				{
-					case PurlinHeadType.AngledCut:
+					case PurlinHeadType.OneCut:
 						optOneCut.Checked = true;
 						break;
-					case PurlinHeadType.Circle1:
+					case PurlinHeadType.Circle:
 						optCircle.Checked = true;
 						break;
 					case PurlinHeadType.Default:
@@ -175,11 +175,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 				}
 				if (optOneCut.Checked)
 				{
-					vdp.HeadType = PurlinHeadType.AngledCut;
+					vdp.HeadType = PurlinHeadType.OneCut;
 				}
 				if (optCircle.Checked)
 				{
-					vdp.HeadType = PurlinHeadType.Circle1;
+					vdp.HeadType = PurlinHeadType.Circle;
 				}
 				result = UpdateDialogDataResult.DataValidated;
 			}

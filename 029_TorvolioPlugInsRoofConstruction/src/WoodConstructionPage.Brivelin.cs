@@ -98,9 +98,9 @@ namespace Torvolio.PlugIns.RoofConstruction
                 RoofCrease crease = prop.DefaultCrease;
                 //采用构件集
                 chkInferiorPurlin.Checked = crease.ParentSection.InferiorPurlin.ToCreate;
-                chkCommonPurlin.Checked = crease.IsComponentUsed(RoofComponentType.CentrePurlin);
+                chkCommonPurlin.Checked = crease.IsComponentUsed(RoofComponentType.CommonPurlin);
                 chkRidgePurlin.Checked = crease.IsComponentUsed(RoofComponentType.RidgePurlin);
-                chkWithCollarBlocks.Checked = crease.IsComponentUsed(RoofComponentType.CollarBoard);
+                chkWithCollarBlocks.Checked = crease.IsComponentUsed(RoofComponentType.CollarBlocks);
                 chkWithRafter.Checked = crease.IsComponentUsed(RoofComponentType.Rafter);
 
                 chkFRafterDist.Checked = (prop.DefaultRafterDivideType == 1);
@@ -116,10 +116,10 @@ namespace Torvolio.PlugIns.RoofConstruction
                 crease.CentrePurlinHeightBE = numCommonPurlinHeightBE.Value;
                 crease.CollarBeamHeightBE = numCollarBlocksHeight.Value;
                 crease.CollarBeamOpt = getCollarBlocksPos();
-                crease.SetComponentUsed(RoofComponentType.CollarBoard, chkWithCollarBlocks.Checked);
+                crease.SetComponentUsed(RoofComponentType.CollarBlocks, chkWithCollarBlocks.Checked);
                 crease.SetComponentUsed(RoofComponentType.Rafter, chkWithRafter.Checked);
                 crease.ParentSection.InferiorPurlin.ToCreate = chkInferiorPurlin.Checked;
-                crease.SetComponentUsed(RoofComponentType.CentrePurlin, chkCommonPurlin.Checked);
+                crease.SetComponentUsed(RoofComponentType.CommonPurlin, chkCommonPurlin.Checked);
                 crease.SetComponentUsed(RoofComponentType.RidgePurlin, chkRidgePurlin.Checked);
                 crease.Rafter.MaxDistance = numMaxRafterDistance.Value;
                 prop.DefaultRafterDivideType = chkFRafterDist.Checked ? 1 : 0;
@@ -135,10 +135,10 @@ namespace Torvolio.PlugIns.RoofConstruction
                         cr1.CollarBeamHeightBE = numCollarBlocksHeight.Value;
                         cr1.CollarBeamOpt = getCollarBlocksPos();
 
-                        cr1.SetComponentUsed(RoofComponentType.CollarBoard, chkWithCollarBlocks.Checked);
+                        cr1.SetComponentUsed(RoofComponentType.CollarBlocks, chkWithCollarBlocks.Checked);
                         cr1.SetComponentUsed(RoofComponentType.Rafter, chkWithRafter.Checked);
                         cr1.ParentSection.InferiorPurlin.ToCreate = chkInferiorPurlin.Checked;
-                        cr1.SetComponentUsed(RoofComponentType.CentrePurlin, chkCommonPurlin.Checked);
+                        cr1.SetComponentUsed(RoofComponentType.CommonPurlin, chkCommonPurlin.Checked);
                         cr1.Rafter.MaxDistance = numMaxRafterDistance.Value; 
                     }
                 }

@@ -221,14 +221,14 @@ namespace Torvolio.PlugIns.RoofConstruction
 
 				this.numRafterWidth.Value = crease.GetWoodDimension(RoofComponentType.Rafter, false);
 				this.numRafterHeight.Value = crease.GetWoodDimension(RoofComponentType.Rafter, true);
-				this.numCollarBeamWidth.Value = crease.GetWoodDimension(RoofComponentType.CollarBeam, false);
-				this.numCollarBeamHeight.Value = crease.GetWoodDimension(RoofComponentType.CollarBeam, true);
+				this.numCollarBeamWidth.Value = crease.GetWoodDimension(RoofComponentType.Collar, false);
+				this.numCollarBeamHeight.Value = crease.GetWoodDimension(RoofComponentType.Collar, true);
 				// Size.x is shown as the width and Size.y as the height. The same mapping is used
 				// when writing back.
 				this.numInferiorPurlinWidth.Value = roofSection.InferiorPurlin.Size.x;
 				this.numInferiorPurlinHeight.Value = roofSection.InferiorPurlin.Size.y;
-				this.numCommonPurlinWidth.Value = crease.GetWoodDimension(RoofComponentType.CentrePurlin, false);
-				this.numCommonPurlinHeight.Value = crease.GetWoodDimension(RoofComponentType.CentrePurlin, true);
+				this.numCommonPurlinWidth.Value = crease.GetWoodDimension(RoofComponentType.Purlin, false);
+				this.numCommonPurlinHeight.Value = crease.GetWoodDimension(RoofComponentType.Purlin, true);
 				this.numRidgePurlinWidth.Value = crease.GetWoodDimension(RoofComponentType.RidgePurlin, false);
 				this.numRidgePurlinHeight.Value = crease.GetWoodDimension(RoofComponentType.RidgePurlin, true);
 				this.numCollarBoardHeight.Value = roofStyle.SizeValleyBoard.y;
@@ -273,11 +273,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 				roofStyle.StartFireUpdateDialog();
 
 				// Update the values for each crease
-				roofCrease.SetWoodDimension(RoofComponentType.CollarBeam, false, this.numCollarBeamWidth.Value);
-				roofCrease.SetWoodDimension(RoofComponentType.CollarBeam, true, this.numCollarBeamHeight.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.Collar, false, this.numCollarBeamWidth.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.Collar, true, this.numCollarBeamHeight.Value);
 
-				roofCrease.SetWoodDimension(RoofComponentType.CentrePurlin, false, this.numCommonPurlinWidth.Value);
-				roofCrease.SetWoodDimension(RoofComponentType.CentrePurlin, true, this.numCommonPurlinHeight.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.Purlin, false, this.numCommonPurlinWidth.Value);
+				roofCrease.SetWoodDimension(RoofComponentType.Purlin, true, this.numCommonPurlinHeight.Value);
 
 				roofStyle.SizeValleyBoard.x = this.numCollarBoardWidth.Value;
 				roofStyle.SizeValleyBoard.y = this.numCollarBoardHeight.Value;
@@ -299,12 +299,12 @@ namespace Torvolio.PlugIns.RoofConstruction
 					{
 						rCrease.SetWoodDimension(RoofComponentType.Rafter, false, this.numRafterWidth.Value);
 						rCrease.SetWoodDimension(RoofComponentType.Rafter, true, this.numRafterHeight.Value);
-						rCrease.SetWoodDimension(RoofComponentType.CollarBeam, false, this.numCollarBeamWidth.Value);
-						rCrease.SetWoodDimension(RoofComponentType.CollarBeam, true, this.numCollarBeamHeight.Value);
-						rCrease.SetWoodDimension(RoofComponentType.CentrePurlin, false, this.numCommonPurlinWidth.Value);
-						rCrease.SetWoodDimension(RoofComponentType.CentrePurlin, true, this.numCommonPurlinHeight.Value);
-						rCrease.SetWoodDimension(RoofComponentType.CollarBoard, false, this.numCollarBoardWidth.Value);
-						rCrease.SetWoodDimension(RoofComponentType.CollarBoard, true, this.numCollarBoardHeight.Value);
+						rCrease.SetWoodDimension(RoofComponentType.Collar, false, this.numCollarBeamWidth.Value);
+						rCrease.SetWoodDimension(RoofComponentType.Collar, true, this.numCollarBeamHeight.Value);
+						rCrease.SetWoodDimension(RoofComponentType.Purlin, false, this.numCommonPurlinWidth.Value);
+						rCrease.SetWoodDimension(RoofComponentType.Purlin, true, this.numCommonPurlinHeight.Value);
+						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, false, this.numCollarBoardWidth.Value);
+						rCrease.SetWoodDimension(RoofComponentType.RidgeValleyRafter, true, this.numCollarBoardHeight.Value);
 					}
 				}
 				// A write-back returns UpdateOk, while a load returns FullUpdateOk. Callers can

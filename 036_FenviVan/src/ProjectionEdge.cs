@@ -201,7 +201,7 @@ namespace FenviVan
 					if (create)
 					{
 						if (ParentCrease.InfPurlin != null)
-							ParentCrease.InfPurlin.LocationType = Torvolio.CaltaRa.Elements.Roof.ePurlinLocationType.eRotatedLocal;
+							ParentCrease.InfPurlin.LocationType = Torvolio.CaltaRa.Elements.Roof.ePurlinLocationType.pltLongitudinal;
 					}
 
 					return success;

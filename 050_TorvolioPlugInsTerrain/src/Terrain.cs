@@ -531,10 +531,10 @@ namespace Torvolio.Plugins.Terrain
 			this.m_Terrain.CategoryTools.Add(fenceTools);
 
 			// Two fence property objects are registered for the same BaseFence type: the default
-			// one and one for PathPlaneType.FollowTerrain. The dialog handler accepts both because it
+			// one and one for PathPlaneType.PLANE. The dialog handler accepts both because it
 			// compares only BaseObjectType.
 			this.m_plugInHost.RegisterBasePropertiesObject(new BaseFenceProperties(typeof(BaseFence), true));
-			this.m_plugInHost.RegisterBasePropertiesObject(new BaseFenceProperties(typeof(BaseFence), (int)PathPlaneType.FollowTerrain, true));
+			this.m_plugInHost.RegisterBasePropertiesObject(new BaseFenceProperties(typeof(BaseFence), (int)PathPlaneType.PLANE, true));
 
 			ToolsData fenceToolsHorizontalPolygon = new ToolsData(ResourceHelper.GetGuid("FencePolyHorizontal"));
 			fenceToolsHorizontalPolygon.ToolType = ToolsData.TypeOfTool.TYPE_2;
@@ -546,7 +546,7 @@ namespace Torvolio.Plugins.Terrain
 			fenceToolsHorizontalPolygon.ToolClickHandler += OnTerrainFenceHorizontalPolygon;
 			fenceTools.SubOrHowTools.Add(fenceToolsHorizontalPolygon);
 						
-			// The icon and name are the "plane" ones, but the click handler builds a Horizontal
+			// The icon and name are the "plane" ones, but the click handler builds a HORIZONTAL
 			// fence and then pushes a plane chooser on top of it.
 			ToolsData fenceToolsBaseToPlanePolygon = new ToolsData(ResourceHelper.GetGuid("FencePolyPlane"));
 			fenceToolsBaseToPlanePolygon.ToolType = ToolsData.TypeOfTool.TYPE_2;
@@ -942,7 +942,7 @@ namespace Torvolio.Plugins.Terrain
 								view.ActiveFoil,
 								false,
 								true,
-								PathPlaneType.Horizontal);
+								PathPlaneType.HORIZONTAL);
 			view.Document.ToolStack.Push(fenceTool, true);
 		}
 
@@ -954,7 +954,7 @@ namespace Torvolio.Plugins.Terrain
 								view.ActiveFoil,
 								false,
 								true,
-								PathPlaneType.Horizontal);
+								PathPlaneType.HORIZONTAL);
 			view.Document.ToolStack.Push(fenceTool, true);
 
 			// Pushed after the fence tool, so the plane chooser sits on top of the stack and runs
@@ -970,9 +970,9 @@ namespace Torvolio.Plugins.Terrain
 											view.ActiveFoil,
 											false,
 											true,
-											PathPlaneType.FollowTerrain);
-			// The "follow terrain" button builds a FollowTerrain fence, and the "follow terrain planar"
-			// button below builds a FollowTerrainTopPlanar fence.
+											PathPlaneType.PLANE);
+			// The "follow terrain" button builds a PLANE fence, and the "follow terrain planar"
+			// button below builds a TERRAIN fence.
 			view.Document.ToolStack.Push(fenceTool, true);
 		}
 
@@ -983,7 +983,7 @@ namespace Torvolio.Plugins.Terrain
 											view.ActiveFoil,
 											false,
 											true,
-											PathPlaneType.FollowTerrainTopPlanar);
+											PathPlaneType.TERRAIN);
 			view.Document.ToolStack.Push(fenceTool, true);
 		}
 		//

@@ -124,9 +124,9 @@ namespace Torvolio.PlugIns.Terrain {
             }
 
             // These steps run in both directions. The complex-profile group is enabled only for
-            // ProfileType.Profile2, and the settings panel only while Create is checked.
+            // ProfileType.Complex, and the settings panel only while Create is checked.
             r.Profile = ah.Face;
-            j.Enabled = v.SelectedIndex == (int)ProfileType.Profile2;
+            j.Enabled = v.SelectedIndex == (int)ProfileType.Complex;
             ag.Enabled = af.Checked;
             updatingDialogData = false;
             return result;

@@ -62,7 +62,7 @@ namespace Torvolio.Plugins.Terrain
 
                     // Graded mode inserts no embankment object at all, only the height points it
                     // produced.
-                    if (newFormBank.CombineMode != BTerrain.TerrainOp.Replace)
+                    if (newFormBank.CombineMode != BTerrain.TerrainOp.Graded)
                     {
                         BEnvironment environ = AECManager.GetEnvironment(document);
                         // Inserts on the tool's foil when that foil belongs to the terrain object,

@@ -54,7 +54,7 @@ namespace Torvolio.Plugins.Terrain
                     drain.Props.EditInDialog = false;
                     // In Combine mode the drain itself is not inserted; its height points are
                     // inserted instead.
-                    if (drain.CombineMode != BTerrain.TerrainOp.Replace)
+                    if (drain.CombineMode != BTerrain.TerrainOp.Combine)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(document);
                         // Insert into the tool's foil if the terrain group holds it, else into the

@@ -64,7 +64,7 @@ namespace Torvolio.Plugins.Terrain
 
                     // In replace mode the hill itself is never inserted; only one height point per
                     // hill point is, each with default properties.
-                    if (terrainFormHill.CombineMode != BTerrain.TerrainOp.Replace)
+                    if (terrainFormHill.CombineMode != BTerrain.TerrainOp.OrReplace)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(this.document);
                         this.document.Insert(terrainFormHill, environment.Terrain.TerrainObject.Foil.BaseObjectList.Contains(this.Foil) ? this.Foil : environment.Terrain.TerrainObject.Foil, ResourceHelper.GetString("strInsertHill"));

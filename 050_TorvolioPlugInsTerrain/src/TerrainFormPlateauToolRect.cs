@@ -92,7 +92,7 @@ namespace Torvolio.Plugins.Terrain
 
                     // In replace mode the plateau itself is not inserted; only its height points
                     // are, as separate height point elements.
-                    if (terrainPlateau.CombineMode != BTerrain.TerrainOp.Replace)
+                    if (terrainPlateau.CombineMode != BTerrain.TerrainOp.topOpReplace)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(document);
                         // The plateau goes into the tool's foil only when that foil is a child of

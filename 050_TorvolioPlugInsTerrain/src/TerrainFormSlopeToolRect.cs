@@ -105,7 +105,7 @@ namespace Torvolio.Plugins.Terrain
                     terrainFormSlope.Props.EditInDialog = false;
                     // In cut-away mode the slope itself is never inserted. Only height points
                     // built from its HeightPoints are inserted.
-                    if (terrainFormSlope.CombineMode != BTerrain.TerrainOp.Replace)
+                    if (terrainFormSlope.CombineMode != BTerrain.TerrainOp.CutAway)
                     {
                         BEnvironment environment = AECManager.GetEnvironment(document);
                         // The tool's foil is used when it belongs to the terrain foil's list.

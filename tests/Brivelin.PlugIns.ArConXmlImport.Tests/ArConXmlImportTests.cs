@@ -89,8 +89,8 @@ namespace Brivelin.PlugIns.ArConXmlImport.Tests
                 Assert.Equal("Ground floor", story.Props.ObjectName);
                 BaseWall[] walls = story.GetObjects(false).OfType<BaseWall>().ToArray();
                 Assert.Equal(new[] { 0.3, 0.1 }, walls.Select(w => Math.Round(w.Thickness, 3)));
-                // file types 0 and 1 are outer walls, higher ones inner walls
-                Assert.Equal(new[] { Torvolio.CaltaRa.Elements.WallType.Outer, Torvolio.CaltaRa.Elements.WallType.CarryingInner }, walls.Select(w => w.Props.WallType).ToArray());
+                // file types 0 and 1 are normal walls, higher ones interior walls
+                Assert.Equal(new[] { Torvolio.CaltaRa.Elements.WallType.Normal, Torvolio.CaltaRa.Elements.WallType.Interior }, walls.Select(w => w.Props.WallType).ToArray());
             }
             File.Delete(file);
         }

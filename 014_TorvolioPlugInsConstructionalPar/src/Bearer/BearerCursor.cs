@@ -189,7 +189,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                 double level = tool.Story.Level;
                 // Solid walls hang below the next level: the top is at LevelAtPos and the bottom
                 // is Height lower. Example: 3.0 - 0.4 gives a bottom at 2.6 and a top at 3.0.
-                if (tool.WallProps.WallType == WallType.Outer)
+                if (tool.WallProps.WallType == WallType.Solid)
                 {
                     level = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
                 }
@@ -306,7 +306,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                 {
                     Vector3 cursorpos = Cursor3D.GetWorldPosition();
                     cursorpos.z = point.z;
-                    if (tool.WallProps.WallType == WallType.Outer)
+                    if (tool.WallProps.WallType == WallType.Solid)
                     {
                         cursorpos.z = tool.Story.LevelAtPos(start2d, StoryLevelType.BelowNext_NonStructural, false) - tool.WallProps.Height;
                     }
@@ -345,7 +345,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
                     lastEnd = point;
                     Vector3 cursorpos = Cursor3D.GetWorldPosition();
                     cursorpos.z = point.z;
-                    if (tool.WallProps.WallType == WallType.Outer)
+                    if (tool.WallProps.WallType == WallType.Solid)
                     {
                         // For Left and Right this uses the already shifted start point, matching
                         // the box that was just built.

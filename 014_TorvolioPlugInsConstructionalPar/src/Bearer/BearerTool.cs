@@ -105,9 +105,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Bearer
         double val2 = val + WallProps.Height;
         // A bottom board hangs under the storey level at the start point: its top is that level
         // and its bottom is one height lower.
-        if (WallProps.WallType == WallType.UnderBeam)
+        if (WallProps.WallType == WallType.BearerBottomBoard)
         {
-          val = storey.LevelAtPos(vector, StoryLevelType.UnfinishedFloor, false) - WallProps.Height;
+          val = storey.LevelAtPos(vector, StoryLevelType.Current, false) - WallProps.Height;
           val2 = val + WallProps.Height;
         }
         BaseBearer baseBearer = new BaseBearer(document, storey, new Vector3(vector, val), new Vector3(vector2, val), val, val2, basePropertiesCollList);

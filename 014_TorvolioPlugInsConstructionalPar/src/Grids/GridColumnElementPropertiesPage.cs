@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     props.Height = nHeight.Value;
                     // Continuous allows resizing in all directions; otherwise only the width is
                     // resized.
-                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.Width;
+                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.All : GridResizeOptions.Width;
                     props.BorderRight = nBorder.Value;
                     props.IgnoreOpenings = chkIgnoreOpenings.Checked;
                     returnCode = UpdateDialogDataResult.DataValidated;
@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     nBorder.Value = props.BorderRight;
                     nWidth.Value = props.Width - props.BorderRight;
                     nHeight.Value = props.Height;
-                    chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.ResizeAll;
+                    chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.All;
                     chkIgnoreOpenings.Checked = props.IgnoreOpenings;
                     returnCode = UpdateDialogDataResult.DataValidated;
                 }

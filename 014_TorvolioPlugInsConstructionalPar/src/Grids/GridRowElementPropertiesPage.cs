@@ -129,7 +129,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                     props.Width = numWidth.Value;
                     // Continuous allows resizing in all directions; otherwise only the width is
                     // resized.
-                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.ResizeAll : GridResizeOptions.Width;
+                    props.ResizeOptions = chkContinuous.Checked ? GridResizeOptions.All : GridResizeOptions.Width;
                     props.BorderTop = numBorder.Value;
                     props.IgnoreOpenings = chkIgnoreOpenings.Checked;
                     returnCode = UpdateDialogDataResult.DataValidated;
@@ -138,7 +138,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Grids
                 {
                     numHeight.Value = props.Height - props.BorderTop;
                     numWidth.Value = props.Width;
-                    chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.ResizeAll;
+                    chkContinuous.Checked = props.ResizeOptions == GridResizeOptions.All;
                     numBorder.Value = props.BorderTop;
                     chkIgnoreOpenings.Checked = props.IgnoreOpenings;
                     returnCode = UpdateDialogDataResult.DataValidated;

@@ -163,7 +163,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
 		private double GetAdditionalHeightForRight(bool right)
 		{
 			AdditionalElementsProperties additionalProps = GetAdditionalProperties();
-			if (additionalProps != null && additionalProps.ShutterType == ShutterType.Support)
+			if (additionalProps != null && additionalProps.ShutterType == ShutterType.RollingShutter)
 			{
 				if (right && !additionalProps.LeaveHeight)
 				{

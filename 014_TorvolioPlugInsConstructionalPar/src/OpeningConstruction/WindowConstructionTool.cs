@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.OpeningConstruction
         #region Constructors
 
         public WindowConstructionTool(Document doc, BFoil foil)
-            : this(doc, foil, InsertionDirection.OutSide)
+            : this(doc, foil, InsertionDirection.Outside)
         {
         }
 

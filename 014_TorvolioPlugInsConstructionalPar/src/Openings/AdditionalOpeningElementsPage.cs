@@ -262,19 +262,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // branch.
                 switch (optShutterType.CheckedIndex) {
                 case 0:
-                    elementsProps.ShutterType = ShutterType.Support;
+                    elementsProps.ShutterType = ShutterType.RollerShutter;
                     break;
                 case 1:
                     elementsProps.ShutterType = ShutterType.Porch;
                     break;
                 case 2:
-                    elementsProps.ShutterType = ShutterType.None;
+                    elementsProps.ShutterType = ShutterType.Simple;
                     break;
                 case 3:
                     elementsProps.ShutterType = ShutterType.None;
                     break;
                 }
-                if (elementsProps.ShutterType == ShutterType.Support) {
+                if (elementsProps.ShutterType == ShutterType.RollerShutter) {
                     // A roller shutter with zero depth offset is shown as 0.001 in the editor (see
                     // the read-back branch), so a value within 1e-05 of 0.001 is stored back as
                     // exactly zero. Other shutter types store the editor value unchanged.
@@ -287,7 +287,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 if (oldShutterType == elementsProps.ShutterType) {
                     if (elementsProps.ShutterType == ShutterType.Porch) {
                         elementsProps.ShutterFilePorch = fileSelShutters.File;
-                    } else if (elementsProps.ShutterType == ShutterType.Support) {
+                    } else if (elementsProps.ShutterType == ShutterType.RollerShutter) {
                         elementsProps.ShutterFile = fileSelShutters.File;
                     }
                 }
@@ -319,7 +319,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 result = UpdateDialogDataResult.DataValidated;
             } else {
                 pick3DObject.Path = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
-                optShutterType.CheckedIndex = elementsProps.ShutterType == ShutterType.None ? 3 : elementsProps.ShutterType == ShutterType.None ? 2 : elementsProps.ShutterType == ShutterType.Porch ? 1 : 0;
+                optShutterType.CheckedIndex = elementsProps.ShutterType == ShutterType.None ? 3 : elementsProps.ShutterType == ShutterType.Simple ? 2 : elementsProps.ShutterType == ShutterType.Porch ? 1 : 0;
                 if (constructionProps != null && casement != null) {
                     optFittingPos.CheckedIndex = casement.Hinge == HingePlacement.Right ? 0 : 1;
                 }
@@ -331,7 +331,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 // A zero offset on a roller shutter is shown as 0.001 rather than 0. The write
                 // branch maps it back to zero, so the two branches must keep the same sentinel and
                 // tolerance.
-                if (elementsProps.ShutterType == ShutterType.Support && Math.Abs(elementsProps.OffsetDepth) < 1e-05) {
+                if (elementsProps.ShutterType == ShutterType.RollerShutter && Math.Abs(elementsProps.OffsetDepth) < 1e-05) {
                     numOffsetDepth.Value = 0.001;
                 } else {
                     numOffsetDepth.Value = elementsProps.OffsetDepth;
@@ -360,12 +360,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         /// both deltas are within 1e-05.
         /// </summary>
         private void NotifyShutterSupportChanges(double oldHeight, bool oldLeaveHeight, ShutterType oldShutterType) {
-            if (oldShutterType != ShutterType.Support && elementsProps.ShutterType != ShutterType.Support) {
+            if (oldShutterType != ShutterType.RollerShutter && elementsProps.ShutterType != ShutterType.RollerShutter) {
                 return;
             }
             supportOffset = 0d;
             double heightOffset = 0d;
-            if (oldShutterType == ShutterType.Support || elementsProps.ShutterType == ShutterType.Support) {
+            if (oldShutterType == ShutterType.RollerShutter || elementsProps.ShutterType == ShutterType.RollerShutter) {
                 if (Math.Abs(oldHeight - elementsProps.Height) > 1e-05) {
                     // With LeaveHeight set, a height change moves the support. Otherwise it
                     // changes the opening height. Example: 0.25 to 0.30 gives an offset of 0.05.
@@ -385,7 +385,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                 } else if (elementsProps.ShutterType != oldShutterType) {
                     // Leaving roller-shutter type gives back the box height to whichever side took
                     // it; entering it takes the new height from that side.
-                    if (oldShutterType == ShutterType.Support) {
+                    if (oldShutterType == ShutterType.RollerShutter) {
                         if (!oldLeaveHeight) {
                             heightOffset = oldHeight;
                         }
@@ -409,23 +409,23 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // also called from within UpdateDialogData.
             bool wasUpdating = updatingDialogData;
             updatingDialogData = true;
-            numOverlap.Enabled = !(elementsProps.ShutterType == ShutterType.Support);
-            numOverlapRight.Enabled = !(elementsProps.ShutterType == ShutterType.Support);
-            chkLeaveHeight.Enabled = elementsProps.ShutterType == ShutterType.Support;
-            lblMaterial.Enabled = elementsProps.ShutterType == ShutterType.None;
-            aecMaterialSelector.Enabled = elementsProps.ShutterType == ShutterType.None;
-            textureTransformSelector.Enabled = elementsProps.ShutterType == ShutterType.None;
-            lbl3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.Support;
-            pick3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.Support;
+            numOverlap.Enabled = !(elementsProps.ShutterType == ShutterType.RollerShutter);
+            numOverlapRight.Enabled = !(elementsProps.ShutterType == ShutterType.RollerShutter);
+            chkLeaveHeight.Enabled = elementsProps.ShutterType == ShutterType.RollerShutter;
+            lblMaterial.Enabled = elementsProps.ShutterType == ShutterType.Simple;
+            aecMaterialSelector.Enabled = elementsProps.ShutterType == ShutterType.Simple;
+            textureTransformSelector.Enabled = elementsProps.ShutterType == ShutterType.Simple;
+            lbl3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.RollerShutter;
+            pick3DObject.Enabled = elementsProps.ShutterType == ShutterType.Porch || elementsProps.ShutterType == ShutterType.RollerShutter;
             fileSelShutters.File = elementsProps.ShutterType == ShutterType.Porch ? elementsProps.ShutterFilePorch : elementsProps.ShutterFile;
             if (elementsProps.ShutterType == ShutterType.Porch) {
                 fileSelShutters.File = elementsProps.ShutterFilePorch;
-            } else if (elementsProps.ShutterType == ShutterType.Support) {
+            } else if (elementsProps.ShutterType == ShutterType.RollerShutter) {
                 fileSelShutters.File = elementsProps.ShutterFile;
             }
             if (elementsProps.ShutterType == ShutterType.Porch) {
                 pick3DObject.Path = elementsProps.ShutterFilePorch;
-            } else if (elementsProps.ShutterType != ShutterType.None) {
+            } else if (elementsProps.ShutterType != ShutterType.Simple) {
                 pick3DObject.Path = elementsProps.ShutterFile;
             }
             sketchProfile.Profile = elementsProps.FoldProps?.Profile;
@@ -480,7 +480,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             preview.Scene.AddObject(openingVisual);
             if (previewOpening != null) {
                 SolidCollList solids = new SolidCollList();
-                double height = elementsProps.ShutterType == ShutterType.Support && chkLeaveHeight.Checked ? previewOpening.Height : previewOpening.Height;
+                double height = elementsProps.ShutterType == ShutterType.RollerShutter && chkLeaveHeight.Checked ? previewOpening.Height : previewOpening.Height;
                 if (wallSolid != null) {
                     Solid openingSolid = previewOpening.CreatePreviewSolid(previewOpening, false, height, wallThickness, elementsProps);
                     openingSolid.Transform(wallInverseMatrix);
@@ -671,7 +671,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         private void OnShutterFileChanged(object sender, FileChangedEventArgs e) {
             if (elementsProps.ShutterType == ShutterType.Porch) {
                 elementsProps.ShutterFilePorch = fileSelShutters.File;
-            } else if (elementsProps.ShutterType == ShutterType.Support) {
+            } else if (elementsProps.ShutterType == ShutterType.RollerShutter) {
                 elementsProps.ShutterFile = fileSelShutters.File;
             }
             OnDialogPageChanged(this, null);

@@ -180,7 +180,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     // inside UpdateDialogData leaves that call's guard in place.
                     bool flag = updatingDialogData;
                     updatingDialogData = true;
-                    if (openingProperties.RabbetType != RabbetType.None)
+                    if (openingProperties.RabbetType != RabbetType.NoRebate)
                     {
                         numElementWidth.Value = edtWidth.Value + openingProperties.RabbetLeft + openingProperties.RabbetRight;
                     }
@@ -198,7 +198,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                     // is set. For example, an opening of 2.20 with rebates of 0.05 at top and
                     // bottom and a 0.30 shutter gives 2.20 + 0.10 - 0.30 = 2.00.
                     double shutterSupportOffset = this.GetShutterSupportOffset(true);
-                    if (openingProperties.RabbetType != RabbetType.None)
+                    if (openingProperties.RabbetType != RabbetType.NoRebate)
                     {
                         numElementHeight.Value = edtHeight.Value + openingProperties.RabbetTop + openingProperties.RabbetBottom - shutterSupportOffset;
                     }
@@ -325,7 +325,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         {
             bool flag = updatingDialogData;
             updatingDialogData = true;
-            if (openingProperties.RabbetType != RabbetType.None)
+            if (openingProperties.RabbetType != RabbetType.NoRebate)
             {
                 edtWidth.Value = numElementWidth.Value - openingProperties.RabbetLeft - openingProperties.RabbetRight;
             }
@@ -347,7 +347,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             bool flag = updatingDialogData;
             double y = this.GetShutterSupportOffset(false);
             updatingDialogData = true;
-            if (openingProperties.RabbetType != RabbetType.None)
+            if (openingProperties.RabbetType != RabbetType.NoRebate)
             {
                 edtHeight.Value = numElementHeight.Value - openingProperties.RabbetTop - openingProperties.RabbetBottom + y;
             }
@@ -366,7 +366,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
         private double GetShutterSupportOffset(bool fromOpeningHeight)
         {
             AdditionalElementsProperties additionalElementsProperties = this.GetOpeningAdditionalElementsProperties();
-            if (additionalElementsProperties.ShutterType == ShutterType.Support)
+            if (additionalElementsProperties.ShutterType == ShutterType.BlindShutter)
             {
                 if (fromOpeningHeight && !additionalElementsProperties.LeaveHeight)
                 {

@@ -29,7 +29,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 
             if (propsList.Count == 0)
             {
-                propsList.Add(new BaseHoleProperties(HoleType.Wall));
+                propsList.Add(new BaseHoleProperties(HoleType.ClassicHole));
             }
 
             // Ceilings are made visible, since holes can only be placed into a visible ceiling.

@@ -31,7 +31,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		/// Val. Constructor
 		/// </summary>
 		public HoleWallTool(Document doc, BFoil foil, string undoText, Cursor cursor, Tool.ExclusiveMode exclusiveMode)
-			: base(doc, foil, undoText, cursor, exclusiveMode, 1, InsertionDirection.OutSide)
+			: base(doc, foil, undoText, cursor, exclusiveMode, 1, InsertionDirection.BothSides)
 		{
 			// Clearing a single selection that shows measure lines removes their clones before the
 			// cursor object is built.

@@ -96,9 +96,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.chkRound05.Checked = openingProps.RoundLastPlace05;
 			this.numeditLineLength.Value = openingProps.MeasureLineLength;
 			this.chkAutoLength.Checked = openingProps.AutoMeasureLineLength;
-			this.optInside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.Inside;
-			this.optHalfOverlapping.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.Overlapping;
-			this.optOutside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.Outside;
+			this.optInside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationInsideOfOpening;
+			this.optHalfOverlapping.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationHalfOverlappingOpening;
+			this.optOutside.Checked = openingProps.MeasurelineRep == OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationOutsideOfOpening;
 			// The checkbox shows the opposite of InverseMeasureLineDir: checked means the line
 			// follows the opening's direction.
 			this.chkOpeningDir.Checked = !openingProps.InverseMeasureLineDir;
@@ -124,7 +124,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 				{
 					// Any custom setting clears the nominal-dimension-only flag, so the measure is
 					// no longer restricted to that form.
-					openingProps.MeasureFlags &= ~OpeningRepresentationProperties.MeasureRepresentation.Show;
+					openingProps.MeasureFlags &= ~OpeningRepresentationProperties.MeasureRepresentation.MeasureRepresentationDisplayOnlyNominalDimension;
 					openingProps.ShowUnit = this.chkShowUnit.Checked;
 					openingProps.GlobalUnit = this.chkUseGlobalUnits.Checked;
 					openingProps.DecimalPlaces = this.cboDecimalPlaces.SelectedIndex;
@@ -136,9 +136,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 					openingProps.MeasureLineLength = this.numeditLineLength.Value;
 					openingProps.SuperscriptLastPlace = this.chkSuperscript.Checked;
 
-					if (this.optInside.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.Inside;
-					else if (this.optHalfOverlapping.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.Overlapping;
-					else openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.Outside;
+					if (this.optInside.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationInsideOfOpening;
+					else if (this.optHalfOverlapping.Checked) openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationHalfOverlappingOpening;
+					else openingProps.MeasurelineRep = OpeningRepresentationProperties.MeasureLineRepresentation.MeasureLineRepresentationOutsideOfOpening;
 
 					openingProps.InverseMeasureLineDir = !this.chkOpeningDir.Checked;
 				}

@@ -167,19 +167,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			this.DrawPreview(properties);
 			if (this.currentSill != null)
 			{
-				this.pnlAngle.Enabled = (this.currentSill.Type != SillType.None);
+				this.pnlAngle.Enabled = (this.currentSill.Type != SillType.Nonexisting);
 				this.grpDimensions.Enabled = this.pnlAngle.Enabled;
 				// The pointed-end type does not use the two angle options, so both are disabled
 				// for it.
-				this.chkFrontOrthogonalToTop.Enabled = (this.currentSill.Type != SillType.Profile);
+				this.chkFrontOrthogonalToTop.Enabled = (this.currentSill.Type != SillType.BoxWithPointedEnd);
 				this.chkBottomUsesAngle.Enabled = this.chkFrontOrthogonalToTop.Enabled;
 			}
 			if (properties != null)
 			{
 				// Each material group is disabled when its own sill does not exist, independent of
 				// which sill is selected.
-				this.grpMaterialOutside.Enabled = (properties.Outside.Type != SillType.None);
-				this.grpMaterialInside.Enabled = (properties.Inside.Type != SillType.None);
+				this.grpMaterialOutside.Enabled = (properties.Outside.Type != SillType.Nonexisting);
+				this.grpMaterialInside.Enabled = (properties.Inside.Type != SillType.Nonexisting);
 				if (this.currentSill != null)
 				{
 					this.grpMaterialOutside.Visible = (this.currentSill == properties.Outside);
@@ -201,11 +201,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// affect the preview.
 			double wallThickness = 0.365;
 			double worldSize = wallThickness;
-			if (properties.Outside.Type != SillType.None)
+			if (properties.Outside.Type != SillType.Nonexisting)
 			{
 				worldSize += properties.Outside.ExtendDepth;
 			}
-			if (properties.Inside.Type != SillType.None)
+			if (properties.Inside.Type != SillType.Nonexisting)
 			{
 				worldSize += properties.Inside.ExtendDepth;
 			}
@@ -219,7 +219,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// The wall's lower edge sits at 1 - Height/Width, so it tracks the control's aspect
 			// ratio; its left edge is shifted right by the inside sill's depth so the inside sill
 			// has room to the left, plus the margin.
-			wallPoints.Add(new Vector2(margin + ((properties.Inside.Type != SillType.None) ? properties.Inside.ExtendDepth : 0.0), 1.0 - (double)sketchSill.Height / (double)sketchSill.Width));
+			wallPoints.Add(new Vector2(margin + ((properties.Inside.Type != SillType.Nonexisting) ? properties.Inside.ExtendDepth : 0.0), 1.0 - (double)sketchSill.Height / (double)sketchSill.Width));
 			wallPoints.Add(new Vector2(wallPoints[0].x + wallThickness, wallPoints[0].y));
 			wallPoints.Add(new Vector2(wallPoints[1].x, 0.25));
 			wallPoints.Add(new Vector2(wallPoints[0].x, 0.25));
@@ -252,7 +252,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		private void DrawSill(Vector2List concretePoints, Vector2List wallPoints, bool outside, SillData sill)
 		{
 			// Nonexisting sills draw nothing, and they also add no depth in DrawPreview.
-			if (sill.Type == SillType.None)
+			if (sill.Type == SillType.Nonexisting)
 			{
 				return;
 			}
@@ -294,7 +294,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
                         ImageTiled = true
                     };
 
-            if (sill.Type == SillType.Profile)
+            if (sill.Type == SillType.BoxWithPointedEnd)
 			{
 				sillsketch.LineProps.Width = 2f;
 				if (this.currentSill == sill)
@@ -310,7 +310,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			    // For BoxWithPointedEnd the thickness is subtracted from the profile height so the
 			    // angle marker sits on the sloped top, not above it.
 			    double height = profile2D.GetPointMax(AxisType.Y).y - profile2D.GetPointMin(AxisType.Y).y;
-				if (sill.Type == SillType.Profile)
+				if (sill.Type == SillType.BoxWithPointedEnd)
 				{
 					height -= sill.Thickness;
 				}

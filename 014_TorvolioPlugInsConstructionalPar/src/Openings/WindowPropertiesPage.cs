@@ -347,7 +347,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
             // A null result is not checked here; this assumes additional element properties are
             // always present in the dialog data.
             AdditionalElementsProperties elemProps = GetAdditionalOpeningElementsProperties();
-            if (elemProps.ShutterType == ShutterType.None)
+            if (elemProps.ShutterType == ShutterType.Slewing)
             {
                 if (ignoreLift && !elemProps.LeaveHeight)
                     return elemProps.Height;

@@ -442,13 +442,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
                 switch (this.curSeg.Filling.FillingType)
                 {
-                    case FillingType.Vertical:
+                    case FillingType.Tube:
                         this.m_FillingTabCtrl.SelectTab(this.m_TubeTab);
                         break;
-                    case FillingType.Horizontal:
+                    case FillingType.Bar:
                         this.m_FillingTabCtrl.SelectTab(this.m_BarTab);
                         break;
-                    case FillingType.Solid:
+                    case FillingType.Panel:
                         this.m_FillingTabCtrl.SelectTab(this.m_PanelTab);
                         break;
                 }
@@ -513,22 +513,22 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.poleBaseSizeZ.Value = this.curSeg.Pole.BaseSize.z;
                 this.poleBaseSizeY.Value = this.curSeg.Pole.BaseSize.y;
                 this.poleBaseSizeX.Value = this.curSeg.Pole.BaseSize.x;
-                this.poleBasicCircle.Checked = this.curSeg.Pole.BaseType == ProfileType.Circle;
-                this.poleBasicRect.Checked = this.curSeg.Pole.BaseType == ProfileType.Rect;
+                this.poleBasicCircle.Checked = this.curSeg.Pole.BaseType == ProfileType.Circular;
+                this.poleBasicRect.Checked = this.curSeg.Pole.BaseType == ProfileType.Rectangular;
                 this.swapPoleBaseDir.Checked = this.curSeg.Pole.SwapBaseDir;
-                this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Vertical;
-                this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Horizontal;
-                this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.Grid;
-                this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Solid;
+                this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Tube;
+                this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Bar;
+                this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.FrameFill;
+                this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Panel;
                 this.solidFillingHasFastener.Checked = this.curSeg.Filling.SolidFilling.FastenerLayout != FastenerType.None;
                 this.railingHeight.Value = this.props.Height;
                 this.segmentLength.Value = this.props.SegmentLength;
                 this.railingDistance.Value = this.props.Distance;
                 this.distanceToLevel.Value = this.props.DistanceToLevel;
                 this.useHandrail.Checked = this.props.WithHandrail;
-                this.boundingPoles.Checked = this.props.PoleOptions.HasFlag(PoleSettings.WithPoles);
-                this.poleRightSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.AtEnd);
-                this.poleLeftSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.AtBeginning);
+                this.boundingPoles.Checked = this.props.PoleOptions.HasFlag(PoleSettings.Bounding);
+                this.poleRightSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.Right);
+                this.poleLeftSide.Checked = this.props.PoleOptions.HasFlag(PoleSettings.Left);
                 this.solidFillingOffsetX.Value = (this.curSeg.Filling.SolidFilling.Offset.x);
                 this.solidFillingOffsetY.Value = (this.curSeg.Filling.SolidFilling.Offset.y);
                 this.solidFillingOffsetZ.Value = (this.curSeg.Filling.SolidFilling.Offset.z);
@@ -539,10 +539,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // example, a filling 1.20 wide with offset 0.05 shows 1.15.
                 this.solidFillingWidth.Value = (this.curSeg.Filling.Size.x - this.curSeg.Filling.SolidFilling.Offset.x);
                 this.solidFillingHeight.Value = (this.curSeg.Filling.Size.z - this.curSeg.Filling.SolidFilling.Offset.y);
-                this.solidFrameInside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Default;
-                this.solidFrameNone.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Simple;
-                this.solidFrameOutside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame;
-                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Rectangle;
+                this.solidFrameInside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Inside;
+                this.solidFrameNone.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.NoFrame;
+                this.solidFrameOutside.Checked = this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside;
+                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Panel;
                 this.verticalBarDistance.Value = vProfile.AverageDistance;
                 this.verticalBarOffsetZ.Value = vProfile.Offset.z;
                 this.verticalBarWithOffsetTop.Checked = vProfile.WithOffsetTop;
@@ -550,9 +550,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.verticalBarOffsetX.Value = vProfile.Offset.x;
                 this.verticalBarOffsetY.Value = vProfile.Offset.y;
                 this.verticalBarDistance.Value = vProfile.Distance;
-                this.verticalFrameInside.Checked = vProfile.FrameLayout == FrameType.Default;
-                this.verticalFrameNone.Checked = vProfile.FrameLayout == FrameType.Simple;
-                this.verticalFrameOutside.Checked = vProfile.FrameLayout == FrameType.Frame;
+                this.verticalFrameInside.Checked = vProfile.FrameLayout == FrameType.Inside;
+                this.verticalFrameNone.Checked = vProfile.FrameLayout == FrameType.NoFrame;
+                this.verticalFrameOutside.Checked = vProfile.FrameLayout == FrameType.Outside;
                 this.verticalBarWithOffsetX.Checked = vProfile.WithOffsetX;
                 this.verticalBarWithOffsetY.Checked = vProfile.WithOffsetY;
                 this.verticalBarAverage.Checked = vProfile.Average;
@@ -572,9 +572,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.horizontalBarFastenerHeight.Value = hProfile.FastenerHeight;
                 this.barOverhangEnd.Value = hProfile.BarOverhang[1];
                 this.barOverhangStart.Value = hProfile.BarOverhang[0];
-                this.horizontalFrameInside.Checked = hProfile.FrameLayout == FrameType.Default;
-                this.horizontalFrameNone.Checked = hProfile.FrameLayout == FrameType.Simple;
-                this.horizontalFrameOutside.Checked = hProfile.FrameLayout == FrameType.Frame;
+                this.horizontalFrameInside.Checked = hProfile.FrameLayout == FrameType.Inside;
+                this.horizontalFrameNone.Checked = hProfile.FrameLayout == FrameType.NoFrame;
+                this.horizontalFrameOutside.Checked = hProfile.FrameLayout == FrameType.Outside;
                 this.horizontalBarWithOffsetX.Checked = hProfile.WithOffsetX;
 
                 this.handrailOffsetZ.Value = curSeg.Handrail.OffsetZ;
@@ -584,13 +584,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // With frame filling, the vertical bar offset and fastener controls are turned
                 // off. Some of them are turned back on by the state logic after this if/else,
                 // which runs in both directions.
-                this.verticalBarWithOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
-                this.verticalBarWithOffsetTop.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
-                this.verticalBarWithOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
-                this.verticalBarOffsetZ.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
-                this.verticalBarOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
-                this.verticalBarOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
-                this.verticalBarWithFastener.Enabled = !(this.curSeg.Filling.FillingType == FillingType.Grid);
+                this.verticalBarWithOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
+                this.verticalBarWithOffsetTop.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
+                this.verticalBarWithOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
+                this.verticalBarOffsetZ.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
+                this.verticalBarOffsetX.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
+                this.verticalBarOffsetY.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
+                this.verticalBarWithFastener.Enabled = !(this.curSeg.Filling.FillingType == FillingType.FrameFill);
                 dialogDataUpdated = UpdateDialogDataResult.PageUpdated;
             }
             else
@@ -627,9 +627,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // set in the starting value.
                 this.props.PoleOptions = this.boundingPoles.Checked ? PoleSettings.WithPoles : (PoleSettings)0;
                 if (this.poleRightSide.Checked)
-                    this.props.PoleOptions += (int)PoleSettings.AtEnd;
+                    this.props.PoleOptions += (int)PoleSettings.Right;
                 if (this.poleLeftSide.Checked)
-                    this.props.PoleOptions += (int)PoleSettings.AtBeginning;
+                    this.props.PoleOptions += (int)PoleSettings.Left;
                 // Using only average segment length
                 this.props.AverageSegmentLength = this.useAverageSegment.Checked;
                 this.props.UseNextLargestSegSize = this.useNextLargestSegSize.Checked;
@@ -644,19 +644,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // Type of panel
                 if (this.fillingTypeTubeFill.Checked)
                 {
-                    this.curSeg.Filling.FillingType = FillingType.Vertical;
+                    this.curSeg.Filling.FillingType = FillingType.Tube;
                 }
                 else if (this.fillingTypeBarFill.Checked)
                 {
-                    this.curSeg.Filling.FillingType = FillingType.Horizontal;
+                    this.curSeg.Filling.FillingType = FillingType.Bar;
                 }
                 else if (this.fillingTypeFrameFill.Checked)
                 {
-                    this.curSeg.Filling.FillingType = FillingType.Grid;
+                    this.curSeg.Filling.FillingType = FillingType.FrameFill;
                 }
                 else
                 {
-                    this.curSeg.Filling.FillingType = FillingType.Solid;
+                    this.curSeg.Filling.FillingType = FillingType.Panel;
                 }
 
                 // The fastener layout depends on both the checkbox and the current frame layout.
@@ -664,9 +664,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // with an inside frame. Every other case gives None. Because FrameLayout is
                 // assigned a few lines later, this uses the layout from before this update.
                 this.curSeg.Filling.SolidFilling.FastenerLayout = this.solidFillingHasFastener.Checked
-                    ? (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame ? FastenerType.Vertical : FastenerType.None)
-                    : (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Default
-                      ? FastenerType.Vertical
+                    ? (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside ? FastenerType.Standard : FastenerType.None)
+                    : (this.curSeg.Filling.SolidFilling.FrameLayout == FrameType.Inside
+                      ? FastenerType.Standard
                       : FastenerType.None);
 
                 this.curSeg.Filling.SolidFilling.Offset.x = solidFillingOffsetX.Value;
@@ -675,19 +675,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.curSeg.Filling.SolidFilling.FrameOffset.y = frameSolidOffsetY.Value;
                 this.curSeg.Filling.SolidFilling.FrameOffset.z = frameSolidOffsetZ.Value;
                 this.curSeg.Filling.SolidFilling.FrameLayout = solidFrameInside.Checked
-                    ? FrameType.Default
-                    : (solidFrameNone.Checked ? FrameType.Simple : FrameType.Frame);
+                    ? FrameType.Inside
+                    : (solidFrameNone.Checked ? FrameType.NoFrame : FrameType.Outside);
                 // A panel type that is not selected here keeps whatever type the segment already
                 // had. The radio button is then set again from the stored type.
-                this.curSeg.Filling.SolidFilling.FillingType = this.solidPanelRadio.Checked ? SolidFillingType.Rectangle : this.curSeg.Filling.SolidFilling.FillingType;
-                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Rectangle;
+                this.curSeg.Filling.SolidFilling.FillingType = this.solidPanelRadio.Checked ? SolidFillingType.Panel : this.curSeg.Filling.SolidFilling.FillingType;
+                this.solidPanelRadio.Checked = this.curSeg.Filling.SolidFilling.FillingType == SolidFillingType.Panel;
                 this.curSeg.Filling.SolidFilling.Size.y = this.solidFillingSizeY.Value;
 
                 // Horizontal bar
                 hProfile.WithFastener = this.horizontalBarWithFastener.Checked;
                 hProfile.FrameLayout = this.horizontalFrameNone.Checked
-                    ? FrameType.Simple
-                    : (this.horizontalFrameInside.Checked ? FrameType.Default : FrameType.Frame);
+                    ? FrameType.NoFrame
+                    : (this.horizontalFrameInside.Checked ? FrameType.Inside : FrameType.Outside);
                 hProfile.Average = this.horizontalBarAverage.Checked;
                 hProfile.WithOffsetX = this.horizontalBarWithOffsetX.Checked;
                 hProfile.Offset.x = this.horizontalBarOffsetX.Value;
@@ -702,8 +702,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // Vertical bar
                 vProfile.WithFastener = this.verticalBarWithFastener.Checked;
                 vProfile.FrameLayout = this.verticalFrameInside.Checked
-                    ? FrameType.Default
-                    : (this.verticalFrameOutside.Checked ? FrameType.Frame : FrameType.Simple);
+                    ? FrameType.Inside
+                    : (this.verticalFrameOutside.Checked ? FrameType.Outside : FrameType.NoFrame);
                 vProfile.Average = this.verticalBarAverage.Checked;
                 vProfile.WithOffsetX = this.verticalBarWithOffsetX.Checked;
                 vProfile.WithOffsetY = this.verticalBarWithOffsetY.Checked;
@@ -745,8 +745,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.curSeg.Pole.BaseSize.y = this.poleBaseSizeY.Value;
                 this.curSeg.Pole.BaseSize.x = this.poleBaseSizeX.Value;
                 this.curSeg.Pole.BaseType = this.poleBasicCircle.Checked
-                    ? ProfileType.Circle
-                    : (this.poleBasicRect.Checked ? ProfileType.Rect : ProfileType.Profile2);
+                    ? ProfileType.Circular
+                    : (this.poleBasicRect.Checked ? ProfileType.Rectangular : ProfileType.Polygon);
                 this.curSeg.Pole.SwapBaseDir = this.swapPoleBaseDir.Checked;
                 dialogDataUpdated = UpdateDialogDataResult.DialogUpdated;
             }
@@ -767,8 +767,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             // because the geometry comes from that object.
             this.m_FillingTab.Enabled = !this.useSegmentObject3D.Checked;
             this.m_SegmentsTab.Enabled = !this.useSegmentObject3D.Checked;
-            this.verticalBarOffsetX.Enabled = this.verticalBarWithOffsetX.Checked && vProfile.FrameLayout == FrameType.Frame;
-            this.verticalBarWithOffsetX.Enabled = vProfile.FrameLayout == FrameType.Frame;
+            this.verticalBarOffsetX.Enabled = this.verticalBarWithOffsetX.Checked && vProfile.FrameLayout == FrameType.Outside;
+            this.verticalBarWithOffsetX.Enabled = vProfile.FrameLayout == FrameType.Outside;
             this.verticalBarOffsetY.Enabled = this.verticalBarWithOffsetY.Checked;
             this.useAverageSegment.Enabled = !this.userChanged.Checked;
             this.useNextLargestSegSize.Enabled = this.useAverageSegment.Checked && this.useAverageSegment.Enabled;
@@ -778,13 +778,13 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
             this.horizontalBarCount.Value = hProfile.BarsCount;
             this.horizontalBarCount.Enabled = hProfile.BarPositions.Count > 0;
-            this.horizontalBarOffsetZ.Enabled = hProfile.FrameLayout != FrameType.Simple;
+            this.horizontalBarOffsetZ.Enabled = hProfile.FrameLayout != FrameType.NoFrame;
             this.horizontalBarAverageDistance.Value = hProfile.AverageDistance;
             this.horizontalBarDistance.Value = hProfile.Distance;
             this.horizontalBarFastenerHeight.Enabled = this.horizontalBarWithFastener.Checked;
             this.poleRightSide.Enabled = !this.useSegmentObject3D.Checked;
             this.poleLeftSide.Enabled = !this.useSegmentObject3D.Checked;
-            this.barOverhangEnd.Enabled = hProfile.FrameLayout != FrameType.Simple;
+            this.barOverhangEnd.Enabled = hProfile.FrameLayout != FrameType.NoFrame;
             this.horizontalBarCount.Enabled = this.horizontalBarUseCount.Checked;
             this.horizontalBarDistance.Enabled = this.horizontalBarUseDistance.Checked;
             this.verticalBarOffsetZ.Enabled = this.verticalBarWithOffsetTop.Checked;
@@ -797,19 +797,19 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             this.verticalBarCount.Enabled = !this.verticalBarUseDistance.Checked;
             this.verticalBarFastenerHeight.Enabled = this.verticalBarWithFastener.Checked;
 
-            this.solidFillingHasFastener.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame;
+            this.solidFillingHasFastener.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside;
 
-            this.solidFillingOffsetX.Enabled = (this.curSeg.Filling.SolidFilling.FrameLayout != FrameType.Simple);
-            this.solidFillingOffsetZ.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame);
-            this.solidFillingOffsetY.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame);
+            this.solidFillingOffsetX.Enabled = (this.curSeg.Filling.SolidFilling.FrameLayout != FrameType.NoFrame);
+            this.solidFillingOffsetZ.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside);
+            this.solidFillingOffsetY.Enabled = !(curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside);
 
-            this.m_PanelFrameGroup.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame;
+            this.m_PanelFrameGroup.Enabled = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside;
 
-            this.verticalBarWithFastener.Enabled = vProfile.FrameLayout == FrameType.Frame;
-            this.horizontalBarWithFastener.Enabled = hProfile.FrameLayout == FrameType.Frame;
+            this.verticalBarWithFastener.Enabled = vProfile.FrameLayout == FrameType.Outside;
+            this.horizontalBarWithFastener.Enabled = hProfile.FrameLayout == FrameType.Outside;
 
             // A pole base can only be set for poles that do not use a custom profile.
-            this.m_PoleBaseGroup.Enabled = !(this.curSeg.Pole.ProfileType == ProfileType.Object3D);
+            this.m_PoleBaseGroup.Enabled = !(this.curSeg.Pole.ProfileType == ProfileType.CustomProfile);
             this.poleBaseParam.Enabled = this.poleUseBase.Checked;
 
             // For a pole fixed at the wall, the base is turned sideways, so the three size fields
@@ -820,15 +820,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             this.swapPoleBaseDir.Enabled = this.curSeg.Pole.FixedAtWall;
             this.poleDistanceBottom.Enabled = this.polePosWallRadio.Checked;
 
-            solidFillingBottomLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame ? Resources.Strings.strDistanceFrameBottom : Resources.Strings.strDistanceBottom;
-            this.solidFillingHandrailLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Frame ? Resources.Strings.strDistanceFrameHandrail : Resources.Strings.strDistanceHandrail;
+            solidFillingBottomLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside ? Resources.Strings.strDistanceFrameBottom : Resources.Strings.strDistanceBottom;
+            this.solidFillingHandrailLabel.Text = curSeg.Filling.SolidFilling.FrameLayout == FrameType.Outside ? Resources.Strings.strDistanceFrameHandrail : Resources.Strings.strDistanceHandrail;
             m_HandrailGroup.Enabled = props.WithHandrail;
             handrailProfileSelector.Enabled = props.WithHandrail;
             connectorProfileSelector.Enabled = props.WithHandrail;
 
             switch (this.curSeg.Filling.FillingType)
             {
-                case FillingType.Grid:
+                case FillingType.FrameFill:
                     {
                         this.m_BarTab.Enabled = true;
                         this.m_TubeTab.Enabled = true;
@@ -845,14 +845,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         this.frameHProfile.Enabled = true;
                         // The horizontal frame options None and Outside are only offered for 3D
                         // path planes. Inside is always offered.
-                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
+                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
                         this.horizontalFrameInside.Enabled = true;
-                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
+                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
                         this.m_HorizontalBarGroup.Enabled = true;
                         this.m_PanelFrameGroup.Enabled = false;
                         break;
                     }
-                case FillingType.Horizontal:
+                case FillingType.Bar:
                     {
                         this.frameVProfile.Enabled = false;
                         this.barVProfile.Enabled = false;
@@ -869,12 +869,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         this.m_HorizontalBarGroup.Enabled = true;
                         this.barHProfile.Enabled = true;
                         this.frameHProfile.Enabled = true;
-                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
+                        this.horizontalFrameNone.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
                         this.horizontalFrameInside.Enabled = true;
-                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.FollowTerrain;
+                        this.horizontalFrameOutside.Enabled = this.props.PlaneType == PathPlaneType.PathPlaneType3D;
                         break;
                     }
-                case FillingType.Vertical:
+                case FillingType.Tube:
                     {
                         this.m_HorizontalBarGroup.Enabled = false;
                         this.barHProfile.Enabled = false;
@@ -896,7 +896,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         this.m_VerticalBarGroup.Enabled = true;
                         break;
                     }
-                case FillingType.Solid:
+                case FillingType.Panel:
                     {
                         this.m_PanelGroup.Enabled = true;
                         this.panelFrameProfile.Enabled = true;
@@ -919,9 +919,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                         break;
                     }
             }
-            this.barFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Horizontal;
-            this.tubeFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Vertical;
-            this.panelFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Solid;
+            this.barFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Bar;
+            this.tubeFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Tube;
+            this.panelFillCheck.Checked = this.curSeg.Filling.FillingType == FillingType.Panel;
             // The checkbox for the current filling type is disabled, so it cannot be cleared.
             // Another type is chosen by checking a different box.
             this.barFillCheck.Enabled = !this.barFillCheck.Checked;
@@ -1027,38 +1027,38 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
             if (sender == this.barFillCheck && this.barFillCheck.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Horizontal;
+                this.curSeg.Filling.FillingType = FillingType.Bar;
             }
             else if (sender == this.tubeFillCheck && this.tubeFillCheck.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Vertical;
+                this.curSeg.Filling.FillingType = FillingType.Tube;
             }
             else if (sender == this.panelFillCheck && this.panelFillCheck.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Solid;
+                this.curSeg.Filling.FillingType = FillingType.Panel;
             }
             else if (sender == this.fillingTypeBarFill && this.fillingTypeBarFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Horizontal;
+                this.curSeg.Filling.FillingType = FillingType.Bar;
             }
             else if (sender == this.fillingTypeTubeFill && this.fillingTypeTubeFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Vertical;
+                this.curSeg.Filling.FillingType = FillingType.Tube;
             }
             else if (sender == this.fillingTypePanelFill && this.fillingTypePanelFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Solid;
+                this.curSeg.Filling.FillingType = FillingType.Panel;
             }
             else if (sender == this.fillingTypeFrameFill && this.fillingTypeFrameFill.Checked)
             {
-                this.curSeg.Filling.FillingType = FillingType.Grid;
+                this.curSeg.Filling.FillingType = FillingType.FrameFill;
             }
             // The four radio buttons are set again from the stored type, so the checkboxes and
             // radio buttons always show the same filling type.
-            this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Horizontal;
-            this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Solid;
-            this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Vertical;
-            this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.Grid;
+            this.fillingTypeBarFill.Checked = this.curSeg.Filling.FillingType == FillingType.Bar;
+            this.fillingTypePanelFill.Checked = this.curSeg.Filling.FillingType == FillingType.Panel;
+            this.fillingTypeTubeFill.Checked = this.curSeg.Filling.FillingType == FillingType.Tube;
+            this.fillingTypeFrameFill.Checked = this.curSeg.Filling.FillingType == FillingType.FrameFill;
             this.updatingDialogData = oldState;
 
             base.OnDialogPageChanged(sender, e);
@@ -1122,7 +1122,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
             {
                 // The horizontal bars are lowered by the handrail offset only when they have no
                 // frame and a handrail with a connector is used.
-                double topOffz = this.curSeg.Filling.HorizontalGrid.FrameLayout == FrameType.Simple && this.props.WithHandrail && this.curSeg.Handrail.WithConnector ? this.curSeg.Handrail.OffsetZ : 0;
+                double topOffz = this.curSeg.Filling.HorizontalGrid.FrameLayout == FrameType.NoFrame && this.props.WithHandrail && this.curSeg.Handrail.WithConnector ? this.curSeg.Handrail.OffsetZ : 0;
                 this.curSeg.Filling.HorizontalGrid.LoadAndScaleObject3D(barHProfile.ChangeFile, new Line3(Vector3.zeroVector, new Vector3(this.curSeg.Filling.HorizontalGrid.Size.x, 0, 0)), topOffz, this.curSeg.Filling.HorizontalGrid.ObjectNode);
             }
             else
@@ -1131,7 +1131,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 // pole width. The comparison is exact, so Bounding combined with Left or Right
                 // does not add it.
                 this.curSeg.Filling.VerticalGrid.LoadAndScaleObject3D(barVProfile.ChangeFile, 
-                    new Line3(Vector3.zeroVector, new Vector3(this.curSeg.Filling.VerticalGrid.Size.x +(this.props.PoleOptions==PoleSettings.WithPoles ?this.curSeg.Pole.Width : 0), 0,0)), 0.0,
+                    new Line3(Vector3.zeroVector, new Vector3(this.curSeg.Filling.VerticalGrid.Size.x +(this.props.PoleOptions==PoleSettings.Bounding ?this.curSeg.Pole.Width : 0), 0,0)), 0.0,
                     this.curSeg.Filling.VerticalGrid.ObjectNode);
             }
             this.OnDialogPageChanged(sender, e);
@@ -1139,7 +1139,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 
         private void poleModified_Changed(object sender, EventArgs e)
         {
-            if (this.curSeg.Pole.ProfileType == ProfileType.Object3D)
+            if (this.curSeg.Pole.ProfileType == ProfileType.CustomProfile)
             {
                 // Only custom pole profiles need their 3D node loaded again along the segment
                 // line.
@@ -1164,15 +1164,15 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
                 this.curSeg.Filling.HorizontalGrid.Distance = this.horizontalBarDistance.Value;
             // Horizontal bars are rebuilt only for bar and frame filling, and vertical bars only
             // for tube and frame filling, because those are the filling types that use each grid.
-            if (this.curSeg.Filling.FillingType == FillingType.Grid ||
-                this.curSeg.Filling.FillingType == FillingType.Horizontal)
+            if (this.curSeg.Filling.FillingType == FillingType.FrameFill ||
+                this.curSeg.Filling.FillingType == FillingType.Bar)
                 this.curSeg.Filling.HorizontalGrid.RebuildBars();
             this.curSeg.Filling.VerticalGrid.Average = this.verticalBarAverage.Checked;
             this.curSeg.Filling.VerticalGrid.BarsCount = (int)(this.verticalBarUseCount.Checked ? this.verticalBarCount.Value : -1);
             if (this.verticalBarUseDistance.Checked)
                 this.curSeg.Filling.VerticalGrid.Distance = this.verticalBarDistance.Value;
-            if (this.curSeg.Filling.FillingType == FillingType.Grid ||
-                this.curSeg.Filling.FillingType == FillingType.Vertical)
+            if (this.curSeg.Filling.FillingType == FillingType.FrameFill ||
+                this.curSeg.Filling.FillingType == FillingType.Tube)
                 this.curSeg.Filling.VerticalGrid.RebuildBars();
 
             this.updatingDialogData = false;

@@ -20,12 +20,12 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 			// Uses the shared ellipsoidal support properties found on the application, so edits
 			// carry over to later uses of the tool.
 			props = (BaseSupportProperties)Application.BaseProps.FindBaseProperties(
-				typeof (BaseSupport), (int) SupportType.Elliptical);
+				typeof (BaseSupport), (int) SupportType.Ellipsoidal);
 			if (props == null)
 			{
 				// If none are stored, new properties are created here. They are not added to the
 				// shared set.
-				props = new BaseSupportProperties(SupportType.Elliptical, true);
+				props = new BaseSupportProperties(SupportType.Ellipsoidal, true);
 			}
 
 			// Height is taken from the target foil and must be set before CreateCursor builds the

@@ -23,7 +23,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 
 			if( this.props == null )
 			{
-				this.props = new BaseSupportProperties( SupportType.Rectangular, true );
+				this.props = new BaseSupportProperties( SupportType.Beam, true );
 			}
 
 			// init height

@@ -75,7 +75,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Support
 					// With auto height the support spans from the layer to the storey's structural
 					// level at the placed point; the value is absolute, hence the subtraction
 					// below. Example: level 3.0, layer at 0.5 gives a height of 2.5.
-					props.Height = story.LevelAtPos( new Vector2( this.currentPoint ), StoryLevelType.StoryTopLevel, true );
+					props.Height = story.LevelAtPos( new Vector2( this.currentPoint ), StoryLevelType.Structure, true );
 
 					// make relative - hack - forget about special case of level ref in BStoryForAttached
 					BFoilAEC foilAec = this.foil as BFoilAEC;

@@ -346,11 +346,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 BaseWall foundWall = document.FindBaseObjectByGuid(interWall.WallGuid) as BaseWall;
                 // Walls meeting the chosen wall inside its length are skipped; only those at the
                 // moving end are kept.
-                if(foundWall != null && interWall.Location != IntersectionLocation.Between)
+                if(foundWall != null && interWall.Location != IntersectionLocation.Inside)
                 {
-                    if (startP1 && interWall.Location == IntersectionLocation.Beginning)
+                    if (startP1 && interWall.Location == IntersectionLocation.PointP1)
                         allWalls.Add(foundWall);
-                    if (!startP1 && interWall.Location == IntersectionLocation.End)
+                    if (!startP1 && interWall.Location == IntersectionLocation.PointP2)
                         allWalls.Add(foundWall);
                 }
             }

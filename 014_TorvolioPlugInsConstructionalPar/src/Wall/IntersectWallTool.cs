@@ -53,9 +53,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 					// The comparisons are strict, so a click exactly halfway leaves the location
 					// at None. The click then goes on to normal wall selection instead of removal.
 					if (w1Dist < w2Dist && CurrentWall.HasFixedIntersection(true))
-						location = IntersectionLocation.Between;
+						location = IntersectionLocation.w1_w2;
 					else if (w2Dist < w1Dist && CurrentWall.HasFixedIntersection(false))
-						location = IntersectionLocation.Between;
+						location = IntersectionLocation.w2_w1;
 					if (location != IntersectionLocation.None)
 					{
 						if (MessageBox.Show(ResourceHelper.GetString("msgRemoveFixedIntersection"), ResourceHelper.GetString("strWallFixedIntersection"),
@@ -148,9 +148,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 						IntersectionLocation w2loc = WallIntersector.GetIntersectionLocationW1W2(wall2, wall1, false);
 						// The bool argument picks the wall's beginning when true, as the choice of
 						// FixedIntersectedWallBeginning below shows.
-						if (wall1.HasFixedIntersection(w1loc == IntersectionLocation.Between))
+						if (wall1.HasFixedIntersection(w1loc == IntersectionLocation.w1_w2))
 						{
-							BaseWall oldWall = (w1loc == IntersectionLocation.Between) ? wall1.FixedIntersectedWallBeginning : wall1.FixedIntersectedWallEnd;
+							BaseWall oldWall = (w1loc == IntersectionLocation.w1_w2) ? wall1.FixedIntersectedWallBeginning : wall1.FixedIntersectedWallEnd;
 							wall1.DisconnectFixedIntersection(w1loc);
 							// Reset is followed by copying the preview outline in again, so
 							// dropping the old connection does not discard the adjusted edges.
@@ -160,9 +160,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 							// oldConnectedWalls.
 							wall1.TopViewEdges.CopyValuesFrom(w1Edges);
 						}
-						if (wall2.HasFixedIntersection(w2loc == IntersectionLocation.Between))
+						if (wall2.HasFixedIntersection(w2loc == IntersectionLocation.w1_w2))
 						{
-							BaseWall oldWall = (w2loc == IntersectionLocation.Between) ? wall2.FixedIntersectedWallBeginning : wall2.FixedIntersectedWallEnd;
+							BaseWall oldWall = (w2loc == IntersectionLocation.w1_w2) ? wall2.FixedIntersectedWallBeginning : wall2.FixedIntersectedWallEnd;
 							wall2.DisconnectFixedIntersection(w2loc);
 							wall2.Reset();
 							oldConnectedWalls.Add(oldWall);

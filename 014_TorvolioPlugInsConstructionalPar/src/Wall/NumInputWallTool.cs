@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             m_CurrentWall = m_OwnerTool.Walls[0];
             // Centre is the default; the owner's Left or Right input mode switches the measured
             // side to that face.
-            m_WallSide = Torvolio.CaltaRa.Elements.WallSideNumInput.Axis;
+            m_WallSide = Torvolio.CaltaRa.Elements.WallSideNumInput.Center;
             if (m_OwnerTool.Mode == WallTool.InputMode.Left)
                 m_WallSide = Torvolio.CaltaRa.Elements.WallSideNumInput.Left;
             if (m_OwnerTool.Mode == WallTool.InputMode.Right)
@@ -140,7 +140,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 // chosen face and rebuild the centre line half a thickness away from it.
                 switch (wall_side)
                 {
-                    case Torvolio.CaltaRa.Elements.WallSideNumInput.Axis:
+                    case Torvolio.CaltaRa.Elements.WallSideNumInput.Center:
                         Vector2 v = new Vector2(m_CurrentWall.CenterLine.p2);
                         v2d = startPoint.AddedToPoint(start_length, direction);
                         move_diff = new Vector3(v2d.Subtracted(v));
@@ -233,7 +233,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 {
                     switch (m_WallSide)
                     {
-                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Axis:
+                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Center:
                             firstW.CenterLine.p1.CopyValuesFrom(lastW.CenterLine.p2);
                             break;
                         case Torvolio.CaltaRa.Elements.WallSideNumInput.Left:
@@ -268,7 +268,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 {
                     switch (m_WallSide)
                     {
-                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Axis:
+                        case Torvolio.CaltaRa.Elements.WallSideNumInput.Center:
                             lastW.CenterLine.p2.CopyValuesFrom(firstW.CenterLine.p1);
                             break;
                         case Torvolio.CaltaRa.Elements.WallSideNumInput.Left:

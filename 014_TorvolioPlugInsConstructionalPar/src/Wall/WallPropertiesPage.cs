@@ -373,9 +373,9 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			for (int i = 0; i < 5; i++)
 				cboWallType.Items.Add(BaseWallProperties.GetTypeDescription(i));
 
-			if (props.Parent == null || props.WallType == WallType.Outer || props.WallType == WallType.Outer)
+			if (props.Parent == null || props.WallType == WallType.Corner || props.WallType == WallType.Skew)
 				cboWallType.Enabled = false;
-			if (props.WallType >= 0 && props.WallType <= WallType.Outer)
+			if (props.WallType >= 0 && props.WallType <= WallType.DoubleInclined)
 				cboWallType.SelectedIndex = (int)props.WallType;
 		}
 
@@ -429,8 +429,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 		/// </summary>
 		private void aecMaterialSelector_MaterialChanged(object sender, EventArgs e)
 		{
-			if ((aecMaterialSelector.Material.MaterialFlags & MaterialFlags.None) != MaterialFlags.None)
-				aecMaterialSelector.Material.MaterialFlags |= MaterialFlags.None;
+			if ((aecMaterialSelector.Material.MaterialFlags & MaterialFlags.Edited) != MaterialFlags.Edited)
+				aecMaterialSelector.Material.MaterialFlags |= MaterialFlags.Edited;
 			base.OnVisualSubParamChanged(sender, e);
 		}
 
@@ -486,7 +486,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				return;
 
 			props.WallType = wallTypeProps.WallType;
-			if (wallTypeProps.WallType == WallType.Outer)
+			if (wallTypeProps.WallType == WallType.DoubleInclined)
 				props.IntersectionMode = wallTypeProps.IntersectionMode;
 
 			this.layout.CopyValuesFrom(wallTypeProplist);

@@ -104,10 +104,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             this.hm = new WallToolData();
             this.hm.ReadDefaults(new CyDialogDefaultsEventArgs(this.hm, false));
 			this.freezeInput = freezeInput;
-			this.intersectionMode = IntersectionMode.Never;
+			this.intersectionMode = IntersectionMode.NO_INTERSECTION;
 			this.finishResult = Tool.Result.Done;
 			this.walls = new BaseWallList();
-			this.theWallSide = WallSideNumInput.None;
+			this.theWallSide = WallSideNumInput.NULL;
 			this.theCursorType = WallTool.CursorType.TwoPoints;
 			this.mode = WallTool.InputMode.Axis;
 			this.numericRefinish = false;
@@ -139,10 +139,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			this.hm.ReadDefaults(new CyDialogDefaultsEventArgs(this.hm, false));
 			this.freezeInput = freezeInput;
 			this.CreatePropertiesAndCursor(wallType);
-			this.intersectionMode = IntersectionMode.Never;
+			this.intersectionMode = IntersectionMode.NO_INTERSECTION;
 			this.finishResult = Tool.Result.Done;
 			this.walls = new BaseWallList();
-			this.theWallSide = WallSideNumInput.None;
+			this.theWallSide = WallSideNumInput.NULL;
 			this.theCursorType = cursorType;
 			this.mode = WallTool.InputMode.Axis;
 			this.numericRefinish = numericRefinish;
@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // the frozen numeric input or wall creation here; the base result is passed straight
             // back.
             if (wallProps.WallType == WallType.Half_Timbered ||
-                wallProps.WallType == WallType.LightWeight ||
+                wallProps.WallType == WallType.Lightweight ||
                 wallProps.WallType == WallType.Circular)
 			{
 				return toolResult;
@@ -585,7 +585,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 				{
                     document.Insert(baseWall, foilNode, Document.UndoMode.None);
 					BaseObjectCollList baseObjectCollList = new BaseObjectCollList();
-					WallIntersector.AddOneWall(baseWall, foil, IntersectionMode.Never, true, false, baseObjectCollList);
+					WallIntersector.AddOneWall(baseWall, foil, IntersectionMode.NO_INTERSECTION, true, false, baseObjectCollList);
 					foreach (IBaseObject current in baseObjectCollList)
 					{
 						BaseWall baseWall2 = (BaseWall)current;

@@ -403,11 +403,11 @@ namespace ArConImport {
 				subNodes.MoveNext();
 				int typeTruth = XmlConvert.ToInt32(subNodes.Current.InnerXml);
 
-				WallType type = WallType.Outer;
+				WallType type = WallType.Normal;
 				// Export types 0 and 1 become normal walls, and anything above 1 becomes an
 				// interior wall.
 				if(typeTruth > 1) {
-					type = WallType.CarryingInner;
+					type = WallType.Interior;
 				}
 
 				BasePropertiesCollList propsList =

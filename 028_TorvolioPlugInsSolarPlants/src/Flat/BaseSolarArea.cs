@@ -242,7 +242,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat
         bool flag = !ReferenceEquals((object) this, (object) this.GetRoot());
         if (!flag)
         {
-          object updateData = this.GetUpdateData(TreeMutationReason.Transformed);
+          object updateData = this.GetUpdateData(TreeMutationReason.Move);
           this.UpdateTree(Document.UndoMode.None, updateData, false, true, false);
         }
         else

@@ -125,7 +125,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             // The check box is checked for any orientation other than Horizontal.
             // UpdateMountingProps maps checked back to Vertical.
-            chkModuleHorizontalAlignment.Checked = (mSolarPanel.Orientation != PanelOrientation.Landscape) ? true : false;
+            chkModuleHorizontalAlignment.Checked = (mSolarPanel.Orientation != PanelOrientation.Horizontal) ? true : false;
 
             // Keeps the system settings orientation in step with the panel orientation before the
             // layer values below are read.
@@ -205,7 +205,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 
             chkModuleHorizontalAlignment.Enabled = true;
 
-            mSolarPanel.Orientation = chkModuleHorizontalAlignment.Checked ? PanelOrientation.Portrait : PanelOrientation.Landscape;
+            mSolarPanel.Orientation = chkModuleHorizontalAlignment.Checked ? PanelOrientation.Vertical : PanelOrientation.Horizontal;
 
 
             // Start with no cross layer. Only the two-layer branch below sets a cross direction.

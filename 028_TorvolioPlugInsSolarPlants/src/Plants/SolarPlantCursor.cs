@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
 							// parent offset; e.g. 0.04 panel, 0.1 offset, zero parents gives 0.12.
 							double depth = 0.5 * panelProps.Depth;
 							depth += extendedProps.OffsetZ;
-							if ((panelProps.PositionType) == BaseRoofPanelProperties.RoofPanelPositionType.OnCladding)
+							if ((panelProps.PositionType) == BaseRoofPanelProperties.RoofPanelPositionType.OnRoof)
 								depth += cursoredSolarPlant.ParentDepthOffset;
 							depth += panelProps.DepthOffset;
 							

@@ -67,7 +67,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
                 this.chkWidthOnTop.Enabled = false;
                 this.numWidthTop.Enabled = false;
 
-                if (dormerProperties.Typ == eDormerTypes.Trapezoidal || dormerProperties.Typ == eDormerTypes.Arc)
+                if (dormerProperties.Typ == eDormerTypes.Trapez || dormerProperties.Typ == eDormerTypes.Vogen)
                 {
                     this.chkWidthOnTop.Enabled = true;
                     this.numWidthTop.Enabled = true;

@@ -85,10 +85,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 						// Any other supporting point type leaves the current option selection
 						// unchanged.
 						switch (pr.SecFront.WallInfo.SupportingPointType) {
-							case eSupportingPoint.OnCeiling:
+							case eSupportingPoint.OuterCorner:
 								this.optSupportingType.CheckedIndex = 0;
 								break;
-							case eSupportingPoint.OnRafters:
+							case eSupportingPoint.InnerCorner:
 								this.optSupportingType.CheckedIndex = 1;
 								break;
 						}
@@ -123,10 +123,10 @@ namespace Torvolio.PlugIns.RoofConstruction.Dormers
 					// supporting point type as it is.
 					switch (this.optSupportingType.CheckedIndex) {
 						case 0:
-							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OnCeiling;
+							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OuterCorner;
 							break;
 						case 1:
-							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.OnRafters;
+							pr.SecFront.WallInfo.SupportingPointType = eSupportingPoint.InnerCorner;
 							break;
 					}
 					result = UpdateDialogDataResult.DataValidated;

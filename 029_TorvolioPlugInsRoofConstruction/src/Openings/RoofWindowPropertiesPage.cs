@@ -175,12 +175,12 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 		private void UpdateSubControlsState(BaseRoofWindowProperties props, BaseRoofWindowProperties.RevealSide side)
 		{
 		    // Update the controls with the current values
-			edtParapetHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.FixedParapet;
-			edtClearanceHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.FixedClearance;
+			edtParapetHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.eParapet;
+			edtClearanceHeight.Enabled = props.HeightPosition == BaseRoofWindowProperties.HeightPositionType.eClearance;
 			// The angle is editable only for a free reveal on the selected side.
 			edtRevealAngle.Enabled = props.RevealTypes[(int)side] == (int)BaseRoofWindowProperties.RevealType.eRevealFree;
-			chkAlwaysHorizontal.Enabled = side == BaseRoofWindowProperties.RevealSide.Top;
-		    chkAlwaysVertical.Enabled = side == BaseRoofWindowProperties.RevealSide.Bottom;
+			chkAlwaysHorizontal.Enabled = side == BaseRoofWindowProperties.RevealSide.eTop;
+		    chkAlwaysVertical.Enabled = side == BaseRoofWindowProperties.RevealSide.eBottom;
 		}
 
 		#endregion

@@ -56,7 +56,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
                     // gives 0.02.
                     double depthOffset = 0.5 * sp.Depth;
 
-                    if (sp.PositionType == BaseRoofPanelProperties.RoofPanelPositionType.OnCladding)
+                    if (sp.PositionType == BaseRoofPanelProperties.RoofPanelPositionType.OnRoof)
                         depthOffset += panel.ParentDepthOffset;
 
                     depthOffset += sp.DepthOffset;

@@ -57,7 +57,7 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 					// Half the depth brings the panel's centre back so its face sits on the point;
 					// on-roof panels also shift by the parent depth.
 					double depthOffset = solarPanelProps.Depth * 0.5;
-					if (solarPanelProps.PositionType == BaseRoofPanelProperties.RoofPanelPositionType.OnCladding)
+					if (solarPanelProps.PositionType == BaseRoofPanelProperties.RoofPanelPositionType.OnRoof)
 						depthOffset += solarPanel.ParentDepthOffset;
 					depthOffset += solarPanelProps.DepthOffset;
 					// Negated so a positive offset moves the panel against the reference normal.

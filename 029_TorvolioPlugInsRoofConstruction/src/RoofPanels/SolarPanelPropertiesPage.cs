@@ -412,8 +412,8 @@ namespace Torvolio.PlugIns.RoofConstruction.RoofPanels
 			}
 
 			// Peak power only applies to PV panels, so it is greyed out for other panel types.
-			this.lblPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule;
-			this.numPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule;
+			this.lblPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.PV;
+			this.numPeakPower.Enabled = properties.PanelType == BaseRoofPanelProperties.RoofPanelType.PV;
 			
 			// When the offset comes from outside, the page must not edit it.
 			this.lblDepthOffset.Enabled = !properties.IsExternalOffset;

@@ -312,10 +312,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         switch (this.activeSegment.Filling.FillingType)
         {
-          case FillingType.Vertical:
+          case FillingType.VerticalBars:
             this.tabFenceType.SelectTab(this.pageV);
             break;
-          case FillingType.Horizontal:
+          case FillingType.HorizontalBars:
             this.tabFenceType.SelectTab(this.pageH);
             break;
           case FillingType.Solid:
@@ -323,7 +323,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             break;
         }
 
-        if (this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain)
+        if (this.renderPostProperties.PlaneType == PathPlaneType.Terrain)
           this.optHFrameUpright.Enabled = false;
 
         this.chkUserChanged.Enabled = this.renderPostProperties.UserChanged;
@@ -383,7 +383,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       this.ctlVFrameProfile.Initialize((IProfileObjectProvider)this.activeSegment.Filling, Resources.Strings.strFrameProfile, false);
       this.ctlConnectorProfile.Initialize(this.activeSegment.Handrail.ConnectorProfile, this.activeSegment.Handrail.ConnectorProfileType, this.activeSegment.Handrail.ConnectorProfileFile, Resources.Strings.strConnectorProfile, false);
       this.ctlHandrailProfile.Initialize(this.activeSegment.Handrail.Profile, this.activeSegment.Handrail.ProfileType, "", Resources.Strings.strHandrailProfile, false);
-      if (this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain)
+      if (this.renderPostProperties.PlaneType == PathPlaneType.Terrain)
         this.pageFrameProfiles.Visible = false;
       this.ctlPoleProfile.Initialize((IProfileObjectProvider)this.activeSegment.Pole, "", false);
       this.ctlSolidFrameProfile.Initialize((IProfileObjectProvider)this.activeSegment.Filling, Resources.Strings.strFrameProfile, false);
@@ -417,19 +417,19 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                                      && this.activeSegment.UserChanged;
         this.chkUserChanged.Checked = this.renderPostProperties.UserChanged;
 
-        this.chkNonPlanar.Checked = this.renderPostProperties.PlaneType != PathPlaneType.Horizontal;
-        this.chkInclined.Checked = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrainTopPlanar;
+        this.chkNonPlanar.Checked = this.renderPostProperties.PlaneType != PathPlaneType.Plane;
+        this.chkInclined.Checked = this.renderPostProperties.PlaneType == PathPlaneType.Inclined;
 
         this.chkBase.Checked = this.activeSegment.Pole.WithBase;
         this.nedPoleBaseZ.Value = this.activeSegment.Pole.BaseSize.z;
         this.nedPoleBaseY.Value = this.activeSegment.Pole.BaseSize.y;
         this.nedPoleBaseX.Value = this.activeSegment.Pole.BaseSize.x;
-        this.optBaseElliptic.Checked = this.activeSegment.Pole.BaseType == ProfileType.Circle;
-        this.optBaseRectangular.Checked = this.activeSegment.Pole.BaseType == ProfileType.Rect;
+        this.optBaseElliptic.Checked = this.activeSegment.Pole.BaseType == ProfileType.Elliptic;
+        this.optBaseRectangular.Checked = this.activeSegment.Pole.BaseType == ProfileType.Rectangular;
 
-        this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.Vertical;
-        this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.Horizontal;
-        this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Grid;
+        this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.VerticalBars;
+        this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.HorizontalBars;
+        this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Matrix;
         this.optTypeSolid.Checked = this.activeSegment.Filling.FillingType == FillingType.Solid;
 
         this.chkSolidFastener.Checked
@@ -442,9 +442,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedDistance.Value = this.renderPostProperties.Distance;
         this.nedDistanceToLevel.Value = this.renderPostProperties.DistanceToLevel;
         this.chkHandrail.Checked = this.renderPostProperties.WithHandrail;
-        this.chkPoleProtruding.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.WithPoles);
-        this.chkHexagons.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.AtBeginning);
-        this.chkPoleOnly.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.AtEnd);
+        this.chkPoleProtruding.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.Protruding);
+        this.chkHexagons.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.Hexagonal);
+        this.chkPoleOnly.Checked = this.renderPostProperties.PoleOptions.HasFlag(PoleSettings.PoleOnly);
 
         this.nedSolidOffsetX.Value = this.activeSegment.Filling.SolidFilling.Offset.x;
         this.nedSolidOffsetY.Value = this.activeSegment.Filling.SolidFilling.Offset.y;
@@ -458,11 +458,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                                             - this.activeSegment.Filling.SolidFilling.Offset.y;
 
         this.optSolidFrameMirrored.Checked
-          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Default;
+          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Mirrored;
         this.optSolidFrameStandard.Checked
-          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Simple;
+          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Standard;
         this.optSolidFrameUpright.Checked
-          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame;
+          = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright;
 
         this.chkSolidFollowTerrain.Checked = this.activeSegment.Filling.SolidFilling.BottomCrossbarFollowTerrain;
 
@@ -473,9 +473,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedVBarOffsetX.Value = verticalBars.Offset.x;
         this.nedVBarOffsetY.Value = verticalBars.Offset.y;
         this.nedVBarDistance.Value = verticalBars.Distance;
-        this.optVFrameMirrored.Checked = verticalBars.FrameLayout == FrameType.Default;
-        this.optVFrameStandard.Checked = verticalBars.FrameLayout == FrameType.Simple;
-        this.optVFrameUpright.Checked = verticalBars.FrameLayout == FrameType.Frame;
+        this.optVFrameMirrored.Checked = verticalBars.FrameLayout == FrameType.Mirrored;
+        this.optVFrameStandard.Checked = verticalBars.FrameLayout == FrameType.Standard;
+        this.optVFrameUpright.Checked = verticalBars.FrameLayout == FrameType.Upright;
         this.chkVOffsetX.Checked = verticalBars.WithOffsetX;
         this.chkVOffsetY.Checked = verticalBars.WithOffsetY;
         this.chkVBarAverage.Checked = verticalBars.Average;
@@ -483,7 +483,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.optVBarDistance.Checked = !this.optVBarCount.Checked;
         this.nedVFastenerHeight.Value = verticalBars.FastenerHeight;
         this.chkVFollowTerrain.Checked = verticalBars.BottomCrossbarFollowTerrain
-                                         && horizontalBars.FrameLayout == FrameType.Default;
+                                         && horizontalBars.FrameLayout == FrameType.Mirrored;
 
         this.chkHFastener.Checked = horizontalBars.WithFastener;
         this.chkHBarAverage.Checked = horizontalBars.Average;
@@ -496,9 +496,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.nedHFastenerHeight.Value = horizontalBars.FastenerHeight;
         this.nedHBarOverhangEnd.Value = horizontalBars.BarOverhang[1];
         this.nedHBarOverhangStart.Value = horizontalBars.BarOverhang[0];
-        this.optHFrameMirrored.Checked = horizontalBars.FrameLayout == FrameType.Default;
-        this.optHFrameStandard.Checked = horizontalBars.FrameLayout == FrameType.Simple;
-        this.optHFrameUpright.Checked = horizontalBars.FrameLayout == FrameType.Frame;
+        this.optHFrameMirrored.Checked = horizontalBars.FrameLayout == FrameType.Mirrored;
+        this.optHFrameStandard.Checked = horizontalBars.FrameLayout == FrameType.Standard;
+        this.optHFrameUpright.Checked = horizontalBars.FrameLayout == FrameType.Upright;
         this.chkHOffsetX.Checked = horizontalBars.WithOffsetX;
         this.chkHFollowTerrain.Checked = horizontalBars.BottomCrossbarFollowTerrain;
 
@@ -507,7 +507,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.optWithoutConnector.Checked = !this.activeSegment.Handrail.WithConnector;
         this.chkUseObject3D.Checked = this.renderPostProperties.UseSegmentObject3D;
 
-        bool notMatrix = !(this.activeSegment.Filling.FillingType == FillingType.Grid);
+        bool notMatrix = !(this.activeSegment.Filling.FillingType == FillingType.Matrix);
         this.chkVOffsetY.Enabled = notMatrix;
         this.chkVBarOffsetTop.Enabled = notMatrix;
         this.chkVOffsetX.Enabled = notMatrix;
@@ -529,17 +529,17 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.renderPostProperties.DistanceToLevel = this.nedDistanceToLevel.Value;
         this.renderPostProperties.Height = this.nedSegmentHeight.Value;
         this.renderPostProperties.PlaneType = this.chkNonPlanar.Checked
-                                    ? (this.chkInclined.Checked ? PathPlaneType.FollowTerrainTopPlanar : PathPlaneType.FollowTerrain)
-                                    : PathPlaneType.Horizontal;
+                                    ? (this.chkInclined.Checked ? PathPlaneType.Inclined : PathPlaneType.Terrain)
+                                    : PathPlaneType.Plane;
         if ((this.activeSegment != this.renderPostProperties.DefaultSegment))
         {
           this.activeSegment.UserChanged = this.chkUncomplete.Checked;
         }
         this.renderPostProperties.PoleOptions = this.chkPoleProtruding.Checked ? PoleSettings.WithPoles : (PoleSettings)0;
         if (this.chkHexagons.Checked)
-          this.renderPostProperties.PoleOptions |= PoleSettings.AtBeginning;
+          this.renderPostProperties.PoleOptions |= PoleSettings.Hexagonal;
         if (this.chkPoleOnly.Checked)
-          this.renderPostProperties.PoleOptions |= PoleSettings.AtEnd;
+          this.renderPostProperties.PoleOptions |= PoleSettings.PoleOnly;
 
         this.renderPostProperties.AverageSegmentLength = this.chkAverage.Checked;
         this.renderPostProperties.UseNextLargestSegSize = this.optUseNextLargest.Checked;
@@ -551,15 +551,15 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         if (this.optTypeVertical.Checked)
         {
-          this.activeSegment.Filling.FillingType = FillingType.Vertical;
+          this.activeSegment.Filling.FillingType = FillingType.VerticalBars;
         }
         else if (this.optTypeHorizontal.Checked)
         {
-          this.activeSegment.Filling.FillingType = FillingType.Horizontal;
+          this.activeSegment.Filling.FillingType = FillingType.HorizontalBars;
         }
         else if (this.optTypeGrid.Checked)
         {
-          this.activeSegment.Filling.FillingType = FillingType.Grid;
+          this.activeSegment.Filling.FillingType = FillingType.Matrix;
         }
         else
         {
@@ -569,13 +569,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.activeSegment.Filling.SolidFilling.FastenerLayout = this.chkSolidFastener.Checked
                                                                      ? (this.activeSegment.Filling.
                                                                           SolidFilling.FrameLayout
-                                                                        == FrameType.Frame
-                                                                          ? FastenerType.Vertical
+                                                                        == FrameType.Upright
+                                                                          ? FastenerType.Standard
                                                                           : FastenerType.None)
                                                                      : (this.activeSegment.Filling
                                                                           .SolidFilling.FrameLayout ==
-                                                                        FrameType.Default
-                                                                          ? FastenerType.Vertical
+                                                                        FrameType.Mirrored
+                                                                          ? FastenerType.Standard
                                                                           : FastenerType.None);
 
         this.activeSegment.Filling.SolidFilling.Offset.x = this.nedSolidOffsetX.Value;
@@ -583,14 +583,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.activeSegment.Filling.SolidFilling.Offset.z = this.nedSolidOffsetZ.Value;
         this.activeSegment.Filling.SolidFilling.FrameOffset.y = this.nedSolidFrameOffsetY.Value;
         this.activeSegment.Filling.SolidFilling.FrameOffset.z = this.nedSolidFrameOffsetZ.Value;
-        this.activeSegment.Filling.SolidFilling.FrameLayout = this.optSolidFrameMirrored.Checked ? FrameType.Default : (this.optSolidFrameStandard.Checked ? FrameType.Simple : FrameType.Frame);
+        this.activeSegment.Filling.SolidFilling.FrameLayout = this.optSolidFrameMirrored.Checked ? FrameType.Mirrored : (this.optSolidFrameStandard.Checked ? FrameType.Standard : FrameType.Upright);
         this.activeSegment.Filling.SolidFilling.Size.y = this.nedSolidThickness.Value;
         this.activeSegment.Filling.SolidFilling.FillingFromTexture = this.chkSolidFromTexture.Checked;
         this.activeSegment.Filling.SolidFilling.Texture = this.cfsSolidTexture.File;
         this.activeSegment.Filling.SolidFilling.BottomCrossbarFollowTerrain = this.chkSolidFollowTerrain.Checked;
 
         horizontalBars.WithFastener = this.chkHFastener.Checked;
-        horizontalBars.FrameLayout = this.optHFrameStandard.Checked ? FrameType.Simple : (this.optHFrameMirrored.Checked ? FrameType.Default : FrameType.Frame);
+        horizontalBars.FrameLayout = this.optHFrameStandard.Checked ? FrameType.Standard : (this.optHFrameMirrored.Checked ? FrameType.Mirrored : FrameType.Upright);
         horizontalBars.Average = this.chkHBarAverage.Checked;
         horizontalBars.WithOffsetX = this.chkHOffsetX.Checked;
         horizontalBars.Offset.x = this.nedHBarOffsetX.Value;
@@ -604,7 +604,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
         // v bars
         verticalBars.WithFastener = this.chkVFastener.Checked;
-        verticalBars.FrameLayout = this.optVFrameMirrored.Checked ? FrameType.Default : (this.optVFrameUpright.Checked ? FrameType.Frame : FrameType.Simple);
+        verticalBars.FrameLayout = this.optVFrameMirrored.Checked ? FrameType.Mirrored : (this.optVFrameUpright.Checked ? FrameType.Upright : FrameType.Standard);
         verticalBars.Average = this.chkVBarAverage.Checked;
         verticalBars.WithOffsetX = this.chkVOffsetX.Checked;
         verticalBars.WithOffsetY = this.chkVOffsetY.Checked;
@@ -642,8 +642,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         this.activeSegment.Pole.BaseSize.z = this.nedPoleBaseZ.Value;
         this.activeSegment.Pole.BaseSize.y = this.nedPoleBaseY.Value;
         this.activeSegment.Pole.BaseSize.x = this.nedPoleBaseX.Value;
-        this.activeSegment.Pole.BaseType = this.optBaseElliptic.Checked ? ProfileType.Circle
-                                                                        : (this.optBaseRectangular.Checked ? ProfileType.Rect : ProfileType.Profile2);
+        this.activeSegment.Pole.BaseType = this.optBaseElliptic.Checked ? ProfileType.Elliptic
+                                                                        : (this.optBaseRectangular.Checked ? ProfileType.Rectangular : ProfileType.Hexagonal);
 
         this.tfsTextureTransformSegment.Enabled = true;
 
@@ -667,10 +667,10 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
       this.pageFast.Enabled = !this.chkUseObject3D.Checked;
       this.pageCurrentSegment.Enabled = !this.chkUseObject3D.Checked;
-      this.nedVBarOffsetX.Enabled = this.chkVOffsetX.Checked && verticalBars.FrameLayout == FrameType.Frame;
-      this.chkVOffsetX.Enabled = verticalBars.FrameLayout == FrameType.Frame;
+      this.nedVBarOffsetX.Enabled = this.chkVOffsetX.Checked && verticalBars.FrameLayout == FrameType.Upright;
+      this.chkVOffsetX.Enabled = verticalBars.FrameLayout == FrameType.Upright;
       this.nedVBarOffsetY.Enabled = this.chkVOffsetY.Checked;
-      this.chkVFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain && verticalBars.FrameLayout == FrameType.Default;
+      this.chkVFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Terrain && verticalBars.FrameLayout == FrameType.Mirrored;
       this.chkNonPlanar.Enabled = !this.renderPostProperties.UserChanged;
       this.chkInclined.Enabled = !this.renderPostProperties.UserChanged && this.chkNonPlanar.Checked;
       this.chkAverage.Enabled = !this.chkUserChanged.Checked;
@@ -681,14 +681,14 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
       this.nedHBarCount.Value = horizontalBars.BarsCount;
       this.nedHBarCount.Enabled = horizontalBars.BarPositions.Count > 0;
-      this.nedHBarOffsetZ.Enabled = horizontalBars.FrameLayout != FrameType.Simple || this.activeSegment.Filling.FillingType == FillingType.Grid;
+      this.nedHBarOffsetZ.Enabled = horizontalBars.FrameLayout != FrameType.Standard || this.activeSegment.Filling.FillingType == FillingType.Matrix;
       this.nedHBarAverageDistance.Value = horizontalBars.AverageDistance;
       this.nedHBarDistance.Value = horizontalBars.Distance;
       this.nedHFastenerHeight.Enabled = this.chkHFastener.Checked;
-      this.chkHFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain && horizontalBars.FrameLayout == FrameType.Default;
+      this.chkHFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Terrain && horizontalBars.FrameLayout == FrameType.Mirrored;
       this.chkHexagons.Enabled = !this.chkUseObject3D.Checked;
       this.chkPoleOnly.Enabled = !this.chkUseObject3D.Checked;
-      this.nedHBarOverhangEnd.Enabled = horizontalBars.FrameLayout != FrameType.Simple;
+      this.nedHBarOverhangEnd.Enabled = horizontalBars.FrameLayout != FrameType.Standard;
       this.nedHBarCount.Enabled = this.optHBarCount.Checked;
       this.nedHBarDistance.Enabled = this.optHBarDistance.Checked;
 
@@ -702,36 +702,36 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       this.nedVBarCount.Enabled = !this.optVBarDistance.Checked;
       this.nedVFastenerHeight.Enabled = this.chkVFastener.Checked;
 
-      this.chkSolidFastener.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame;
-      this.nedSolidOffsetX.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout != FrameType.Simple;
-      this.nedSolidOffsetZ.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame);
-      this.nedSolidOffsetY.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame);
+      this.chkSolidFastener.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright;
+      this.nedSolidOffsetX.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout != FrameType.Standard;
+      this.nedSolidOffsetZ.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright);
+      this.nedSolidOffsetY.Enabled = !(this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright);
       this.cfsSolidTexture.Enabled = this.chkSolidFromTexture.Checked;
-      this.chkSolidFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain && horizontalBars.FrameLayout == FrameType.Default;
-      this.grpSolidFrame.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame;
-      this.chkVFastener.Enabled = verticalBars.FrameLayout == FrameType.Frame;
-      this.chkHFastener.Enabled = horizontalBars.FrameLayout == FrameType.Frame;
+      this.chkSolidFollowTerrain.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Terrain && horizontalBars.FrameLayout == FrameType.Mirrored;
+      this.grpSolidFrame.Enabled = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright;
+      this.chkVFastener.Enabled = verticalBars.FrameLayout == FrameType.Upright;
+      this.chkHFastener.Enabled = horizontalBars.FrameLayout == FrameType.Upright;
 
-      this.grpPole.Enabled = !(this.activeSegment.Pole.ProfileType == ProfileType.Object3D);
+      this.grpPole.Enabled = !(this.activeSegment.Pole.ProfileType == ProfileType.Extruded);
       this.plBase.Enabled = this.chkBase.Checked;
       this.lblPoleBaseZ.Text = this.activeSegment.Pole.FixedAtWall ? Resources.Strings.strLength : Resources.Strings.strHeight;
       this.lblPoleBaseY.Text = this.activeSegment.Pole.FixedAtWall ? Resources.Strings.strHeight : Resources.Strings.strWidth;
       this.lblPoleBaseX.Text = this.activeSegment.Pole.FixedAtWall ? Resources.Strings.strWidth : Resources.Strings.strLength;
       this.lblSolidBottomDistance.Text =
-        this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame
+        this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright
           ? Resources.Strings.strDistanceFrameBottom
           : Resources.Strings.strDistanceBottom;
-      this.lblSolidTopDistance.Text = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Frame
+      this.lblSolidTopDistance.Text = this.activeSegment.Filling.SolidFilling.FrameLayout == FrameType.Upright
                            ? Resources.Strings.strDistanceFrameHandrail
                            : Resources.Strings.strDistanceHandrail;
       this.grpHandrail.Enabled = this.renderPostProperties.WithHandrail;
       this.ctlHandrailProfile.Enabled = this.renderPostProperties.WithHandrail;
       this.ctlConnectorProfile.Enabled = this.renderPostProperties.WithHandrail;
-      this.chkHandrail.Enabled = !(this.renderPostProperties.PlaneType == PathPlaneType.FollowTerrain);
+      this.chkHandrail.Enabled = !(this.renderPostProperties.PlaneType == PathPlaneType.Terrain);
 
       switch (this.activeSegment.Filling.FillingType)
       {
-        case FillingType.Grid:
+        case FillingType.Matrix:
           this.pageH.Enabled = true;
           this.pageV.Enabled = true;
           this.pageSolid.Enabled = false;
@@ -745,13 +745,13 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.grpHProfiles.Enabled = true;
           this.ctlHBarProfile.Enabled = true;
           this.ctlHFrameProfile.Enabled = true;
-          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
+          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
           this.optHFrameMirrored.Enabled = true;
-          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
+          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
           this.grpHProfiles.Enabled = true;
           this.grpSolidFrame.Enabled = false;
           break;
-        case FillingType.Horizontal:
+        case FillingType.HorizontalBars:
           this.ctlVFrameProfile.Enabled = false;
           this.ctlVBarProfile.Enabled = false;
           this.grpBars.Enabled = false;
@@ -768,11 +768,11 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.grpHProfiles.Enabled = true;
           this.ctlHBarProfile.Enabled = true;
           this.ctlHFrameProfile.Enabled = true;
-          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
+          this.optHFrameStandard.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
           this.optHFrameMirrored.Enabled = true;
-          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Horizontal;
+          this.optHFrameUpright.Enabled = this.renderPostProperties.PlaneType == PathPlaneType.Plane;
           break;
-        case FillingType.Vertical:
+        case FillingType.VerticalBars:
           this.grpHProfiles.Enabled = false;
           this.ctlHBarProfile.Enabled = false;
           this.ctlHFrameProfile.Enabled = false;
@@ -816,8 +816,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           break;
       }
 
-      this.chkTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.Horizontal;
-      this.chkTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.Vertical;
+      this.chkTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.HorizontalBars;
+      this.chkTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.VerticalBars;
       this.chkTypeSolid.Checked = this.activeSegment.Filling.FillingType == FillingType.Solid;
       this.chkTypeHorizontal.Enabled = !this.chkTypeHorizontal.Checked;
       this.chkTypeVertical.Enabled = !this.chkTypeVertical.Checked;
@@ -906,12 +906,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       if (sender == this.chkTypeHorizontal
           && this.chkTypeHorizontal.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.Horizontal;
+        this.activeSegment.Filling.FillingType = FillingType.HorizontalBars;
       }
       else if (sender == this.chkTypeVertical
                && this.chkTypeVertical.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.Vertical;
+        this.activeSegment.Filling.FillingType = FillingType.VerticalBars;
       }
       else if (sender == this.chkTypeSolid
                && this.chkTypeSolid.Checked)
@@ -921,12 +921,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       else if (sender == this.optTypeHorizontal
                && this.optTypeHorizontal.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.Horizontal;
+        this.activeSegment.Filling.FillingType = FillingType.HorizontalBars;
       }
       else if (sender == this.optTypeVertical
                && this.optTypeVertical.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.Vertical;
+        this.activeSegment.Filling.FillingType = FillingType.VerticalBars;
       }
       else if (sender == this.optTypeSolid
                && this.optTypeSolid.Checked)
@@ -936,12 +936,12 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       else if (sender == this.optTypeGrid
                && this.optTypeGrid.Checked)
       {
-        this.activeSegment.Filling.FillingType = FillingType.Grid;
+        this.activeSegment.Filling.FillingType = FillingType.Matrix;
       }
-      this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.Horizontal;
+      this.optTypeHorizontal.Checked = this.activeSegment.Filling.FillingType == FillingType.HorizontalBars;
       this.optTypeSolid.Checked = this.activeSegment.Filling.FillingType == FillingType.Solid;
-      this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.Vertical;
-      this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Grid;
+      this.optTypeVertical.Checked = this.activeSegment.Filling.FillingType == FillingType.VerticalBars;
+      this.optTypeGrid.Checked = this.activeSegment.Filling.FillingType == FillingType.Matrix;
 
       if (sender == this.chkSolidFromTexture)
       {
@@ -1006,7 +1006,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
     {
       if (sender == this.ctlHBarProfile)
       {
-        double z = this.activeSegment.Filling.HorizontalGrid.FrameLayout == FrameType.Simple
+        double z = this.activeSegment.Filling.HorizontalGrid.FrameLayout == FrameType.Standard
                    && this.renderPostProperties.WithHandrail
                    && this.activeSegment.Handrail.WithConnector
                      ? this.activeSegment.Handrail.OffsetZ
@@ -1024,7 +1024,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           this.ctlVBarProfile.ChangeFile,
           new Line3(Vector3.zeroVector,
                     new Vector3(this.activeSegment.Filling.VerticalGrid.Size.x
-                                + (this.renderPostProperties.PoleOptions == PoleSettings.WithPoles
+                                + (this.renderPostProperties.PoleOptions == PoleSettings.Protruding
                                      ? this.activeSegment.Pole.Width
                                      : 0), 0, 0)),
           0,
@@ -1036,7 +1036,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 
     private void OnSSpointPlateTypeChanged(object sender, EventArgs e)
     {
-      if (this.activeSegment.Pole.ProfileType == ProfileType.Object3D)
+      if (this.activeSegment.Pole.ProfileType == ProfileType.Extruded)
       {
         this.activeSegment.Pole.LoadPoleNode(this.activeSegment.SegmentLine, false);
       }
@@ -1055,8 +1055,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       horizontalBars.Average = this.chkHBarAverage.Checked;
       if (this.optHBarDistance.Checked)
         horizontalBars.Distance = this.nedHBarDistance.Value;
-      if (this.activeSegment.Filling.FillingType == FillingType.Grid
-          || this.activeSegment.Filling.FillingType == FillingType.Horizontal)
+      if (this.activeSegment.Filling.FillingType == FillingType.Matrix
+          || this.activeSegment.Filling.FillingType == FillingType.HorizontalBars)
         horizontalBars.RebuildBars();
 
       RailingBarGrid verticalBars = this.activeSegment.Filling.VerticalGrid;
@@ -1064,8 +1064,8 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
       verticalBars.BarsCount = (int)(this.optVBarCount.Checked ? this.nedVBarCount.Value : -1);
       if (this.optVBarDistance.Checked)
         verticalBars.Distance = this.nedVBarDistance.Value;
-      if (this.activeSegment.Filling.FillingType == FillingType.Grid
-          || this.activeSegment.Filling.FillingType == FillingType.Vertical)
+      if (this.activeSegment.Filling.FillingType == FillingType.Matrix
+          || this.activeSegment.Filling.FillingType == FillingType.VerticalBars)
         verticalBars.RebuildBars();
 
       this.updatingDialogData = false;

@@ -108,7 +108,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         #region Constructor
 
         /// <summary>
-        /// Properties come from list 1 for PathPlaneType.FollowTerrainTopPlanar and from list 0 otherwise.
+        /// Properties come from list 1 for PathPlaneType.Location and from list 0 otherwise.
         /// FenceProps is always the first entry, and a default entry is added when the list is
         /// empty.
         /// </summary>
@@ -134,7 +134,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             FreezeDirection = showParamDialog;
 
             basePropsCollList = Torvolio.CyCore.Application.BaseProps.FindBasePropertiesList(typeof(BaseFence),
-                (int)(pathPlaneType == PathPlaneType.FollowTerrainTopPlanar ? 1 : 0));
+                (int)(pathPlaneType == PathPlaneType.Location ? 1 : 0));
 
 
             // Create default props
@@ -476,9 +476,9 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
           m_projectedPoly.MoveEdgesParallel(actualOffset);
 
 
-          // For FollowTerrainTopPlanar paths, the handrail height is added to the pole size and the filling
-          // frame gets the default layout. A pole of 1.0 with a handrail of 0.1 becomes 1.1.
-          if (_PathPlaneType == PathPlaneType.FollowTerrainTopPlanar)
+          // For Location paths, the handrail height is added to the pole size and the filling
+          // frame is set to void. A pole of 1.0 with a handrail of 0.1 becomes 1.1.
+          if (_PathPlaneType == PathPlaneType.Location)
           {
             if (props.WithHandrail == true)
             {
@@ -491,7 +491,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             }
 
             // Fill in whole space to simulate a solid object
-            props.DefaultSegment.Filling.HorizontalGrid.FrameLayout = FrameType.Default;
+            props.DefaultSegment.Filling.HorizontalGrid.FrameLayout = FrameType.Void;
           }
 
 

@@ -1755,7 +1755,7 @@ namespace ad
                             // ridge types other than one plumb cut and lap joint, plane stays
                             // null.
                             double ridgeCutProjection = roofCrease.ParentSection.RafterRidgeCutProjection;
-                            if (roofCrease.RafterRidgeType == eRafterRidgeType.eVertial)
+                            if (roofCrease.RafterRidgeType == eRafterRidgeType.eOnePlumb)
                             {
                                 plane = new PlanePN(new Vector3(edge), Vector3.Normalize(new Vector3(0.0 - direction.y, direction.x, 0.0)));
                             }

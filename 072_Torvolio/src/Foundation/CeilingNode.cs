@@ -48,7 +48,7 @@ namespace Foundation
       // Each opening's outer rectangle is subtracted, e.g. 20 m² contour minus a 1.5 m² opening
       // gives 18.5 m².
       foreach (BaseOpening op in currentCeiling.Openings)
-        area -= op.GetArea(BaseOpening.OpeningContourType.Outside);
+        area -= op.GetArea(BaseOpening.OpeningContourType.ExtRec);
 
       volume = area * currentCeiling.Thickness;
       // Cleared on every call so the layers of an earlier ceiling do not carry into this record.

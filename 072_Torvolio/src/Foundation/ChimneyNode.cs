@@ -54,9 +54,9 @@ namespace Foundation
       height = currentChimney.Height;
       // The cross-section area is kept in a field for export; the lateral result only feeds the
       // display row below.
-      var areaResult = currentChimney.GetAreaResult(BaseChimney.AreaType.ContactArea);
+      var areaResult = currentChimney.GetAreaResult(BaseChimney.AreaType.CrossSection);
       crossSectionArea = areaResult.Area;
-      areaResult = currentChimney.GetAreaResult(BaseChimney.AreaType.SurfaceArea);
+      areaResult = currentChimney.GetAreaResult(BaseChimney.AreaType.Lateral);
 
       AppendElementInfo(Torvolio.PlugIns.QuantitySurvey.ResourceHelper.GetString("strIdentifier"), currentChimney.ItemDescription);
       AppendElementInfo(Torvolio.PlugIns.QuantitySurvey.ResourceHelper.GetString("strWidth"), CreateUnitFromValue(width, Torvolio.PrilaZo.UnitType.Length, AddUnit));

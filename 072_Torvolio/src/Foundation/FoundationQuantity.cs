@@ -53,7 +53,7 @@ namespace Foundation
             area = foundation.Contour.Area;
 
             foreach (var opening in  foundation.Openings)
-                area -= opening.GetArea(BaseOpening.OpeningContourType.Outside);
+                area -= opening.GetArea(BaseOpening.OpeningContourType.Structural);
 
             volume = area*foundation.FoundationProps.Thickness;
 

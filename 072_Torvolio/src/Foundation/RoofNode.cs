@@ -44,11 +44,11 @@ namespace Foundation
 
       // Each call also appends a display row when the roof provides lengths, so the order of these
       // calls is the order of the rows.
-      roofLength = ComputeRoofLength(currentRoof, RoofLengthType.RidgeLength);
+      roofLength = ComputeRoofLength(currentRoof, RoofLengthType.RoofLength);
       eavesLength = ComputeRoofLength(currentRoof, RoofLengthType.EavesLength);
-      wallPlinthLength = ComputeRoofLength(currentRoof, RoofLengthType.ValleyLength);
-      kneewallLength = ComputeRoofLength(currentRoof, RoofLengthType.AngleLength);
-      baseLevelPlusGradientLength = ComputeRoofLength(currentRoof, RoofLengthType.VergeLength);
+      wallPlinthLength = ComputeRoofLength(currentRoof, RoofLengthType.WallPlinthLength);
+      kneewallLength = ComputeRoofLength(currentRoof, RoofLengthType.KneewallLength);
+      baseLevelPlusGradientLength = ComputeRoofLength(currentRoof, RoofLengthType.BaseLevelPlusGradientLength);
     }
 
     public override void CreateElementInfo(List<Torvolio.PlugIns.QuantitySurvey.BaseInformation.AnyBaseInformation> detInfList)

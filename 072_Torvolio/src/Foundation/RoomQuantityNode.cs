@@ -65,7 +65,7 @@ namespace Foundation
             storyName = bRoom.Story.Props.ObjectName;
             roomName = name;
             length = bRoom.GetLength( );
-            var result = bRoom.GetAreaResult(BRoom.AreaType.Din277NetAreaSum);
+            var result = bRoom.GetAreaResult(BRoom.AreaType.Net);
             area = 0;
 			if (result != null)
                 area = result.Area;

@@ -78,14 +78,14 @@ namespace Foundation
 			AppendElementInfo(ResourceHelper.GetString("strDepth"), CreateUnitFromValue(depth, UnitType.utLength, AddUnit));
 			AppendElementInfo(ResourceHelper.GetString("strHeight"), CreateUnitFromValue(height, UnitType.utLength, AddUnit));
 
-			var areaResult = support.GetAreaResult(BaseSupport.SupportAreaType.ContactArea);
+			var areaResult = support.GetAreaResult(BaseSupport.SupportAreaType.Support);
 			// Area is reset so a missing area result reports 0 rather than an earlier value.
 			area = 0.0;
 			if (areaResult != null)
 				area = areaResult.Area;
 
 			// Right now, other supports than those with "profile type" are implemented badly.
-			if (support.SupportProps.SupportType == Torvolio.CaltaRa.Elements.Support.SupportType.Elliptical)
+			if (support.SupportProps.SupportType == Torvolio.CaltaRa.Elements.Support.SupportType.Profile)
 			{
 				var volumeProvider = element as IVolumeProvider;
 				if (volumeProvider != null)

@@ -106,7 +106,7 @@ namespace Foundation
             foreach (WallSide wallSide in wall.WallSides)
             {
                 //Nur wenn es sich um Außenwände handelt, die inneren Flächen werden hier nicht berücksichtigt
-                if (!(wallSide.Location == WallFaceLocation.Right || wallSide.Location == WallFaceLocation.Left))
+                if (!(wallSide.Location == WallFaceLocation.Outside || wallSide.Location == WallFaceLocation.InsideLastSegment))
                     continue;   //innere Wände nicht berücksichtigen
                 if (wallSide.Segments.Count > 0)
                 {
@@ -180,7 +180,7 @@ namespace Foundation
                     }
 
                     //"Außen" oder "Innen" entsprechend eintragen
-                    var sideName = wallSide.Location == WallFaceLocation.Right ? ResourceHelper.GetString("strSideRight") : ResourceHelper.GetString("strSideLeft");
+                    var sideName = wallSide.Location == WallFaceLocation.Outside ? ResourceHelper.GetString("strSideRight") : ResourceHelper.GetString("strSideLeft");
                     AppendElementInfo("", sideName + " " + CreateUnitFromValue(length, UnitType.Length, AddUnit));
 
                     // Netto Wandfläche - Fensterfläche

@@ -318,11 +318,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                         optLayer.Enabled = false;
                         if (sender == optOuter)
                         {
-                            targetType.AdjustmentType = CenterlineAdjustmentType.Outside;
+                            targetType.AdjustmentType = CenterlineAdjustmentType.Outer;
                         }
                         else if (sender == optInner)
                         {
-                            targetType.AdjustmentType = CenterlineAdjustmentType.Inside;
+                            targetType.AdjustmentType = CenterlineAdjustmentType.Inner;
                         }
                         else
                         {
@@ -414,10 +414,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
             
             if (optInner.Checked)
             {
-                return CenterlineAdjustmentType.Inside;
+                return CenterlineAdjustmentType.Inner;
             }
 
-            return CenterlineAdjustmentType.Outside;
+            return CenterlineAdjustmentType.Outer;
         }
         #endregion
 

@@ -155,16 +155,16 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
 			if(updateDialogData)
 			{
 				// Falls through to Outer when none of the other three options is checked.
-				this.target.AdjustmentType = this.optAxis.Checked ? CenterlineAdjustmentType.Axis : this.optInner.Checked ? CenterlineAdjustmentType.Inside : this.optLayer.Checked ? CenterlineAdjustmentType.Layer : CenterlineAdjustmentType.Outside;
+				this.target.AdjustmentType = this.optAxis.Checked ? CenterlineAdjustmentType.Axis : this.optInner.Checked ? CenterlineAdjustmentType.Inner : this.optLayer.Checked ? CenterlineAdjustmentType.Layer : CenterlineAdjustmentType.Outer;
 
 				result = UpdateDialogDataResult.DataValidated;
 			}
 			else
 			{
 				this.optAxis.Checked = target.AdjustmentType == CenterlineAdjustmentType.Axis;
-				this.optInner.Checked = target.AdjustmentType == CenterlineAdjustmentType.Inside;
+				this.optInner.Checked = target.AdjustmentType == CenterlineAdjustmentType.Inner;
 				this.optLayer.Checked = target.AdjustmentType == CenterlineAdjustmentType.Layer;
-				this.optOuter.Checked = target.AdjustmentType == CenterlineAdjustmentType.Outside;
+				this.optOuter.Checked = target.AdjustmentType == CenterlineAdjustmentType.Outer;
 
 				result = UpdateDialogDataResult.DataValidated;
 			}

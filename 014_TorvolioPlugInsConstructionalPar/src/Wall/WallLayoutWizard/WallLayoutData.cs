@@ -220,8 +220,8 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 BaseWall wall = walls[i];
                 // Bearers, strip foundations, curtain walls and columns never form a type. A wall
                 // matching wallTypeToIgnore by layout is skipped as well.
-                if (!(wall is BaseBearer) && !(wall is BaseStripFoundation) && wall.Props.WallType != WallType.LightWeight &&
-                    wall.Props.WallType != WallType.CarryingInner && !WallLayoutType.WallLayoutEquals(wallTypeToIgnore, wall))
+                if (!(wall is BaseBearer) && !(wall is BaseStripFoundation) && wall.Props.WallType != WallType.Curtain &&
+                    wall.Props.WallType != WallType.Column && !WallLayoutType.WallLayoutEquals(wallTypeToIgnore, wall))
                 {
                     //add first type always
                     if (wallLayoutTypes.Count == 0)

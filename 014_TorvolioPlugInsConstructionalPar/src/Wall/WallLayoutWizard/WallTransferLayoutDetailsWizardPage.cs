@@ -145,10 +145,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 {
                     if (grpAdjustment.Enabled)
                     {
-                        targetWall.AdjustmentType = optLayer.Checked ? CenterlineAdjustmentType.Layer
-                            : optAxis.Checked ? CenterlineAdjustmentType.Axis
-                                : optInner.Checked ? CenterlineAdjustmentType.Outside
-                                : CenterlineAdjustmentType.Inside;
+                        targetWall.AdjustmentType = optLayer.Checked ? CenterlineAdjustmentType.Adhere
+                            : optAxis.Checked ? CenterlineAdjustmentType.Center
+                                : optInner.Checked ? CenterlineAdjustmentType.Outer
+                                : CenterlineAdjustmentType.Inner;
                     }
 
                     result = UpdateDialogDataResult.DataValidated;
@@ -157,10 +157,10 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall.WallLayoutWizard
                 {
                     if (grpAdjustment.Enabled)
                     {
-                        optAxis.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Axis;
-                        optLayer.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Layer;
-                        optInner.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Outside;
-                        optOuter.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Inside;
+                        optAxis.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Center;
+                        optLayer.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Adhere;
+                        optInner.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Outer;
+                        optOuter.Checked = targetWall.AdjustmentType == CenterlineAdjustmentType.Inner;
                     }
 
                     result = UpdateDialogDataResult.DataValidated;

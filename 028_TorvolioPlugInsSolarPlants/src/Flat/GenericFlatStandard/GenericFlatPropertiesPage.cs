@@ -415,8 +415,8 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.GenericFlatStandard
 			numDistanceBetween.Editable = true;
 			numStandDistance.Editable = !prop.StandOnTheEnds;
 
-			lblPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule);
-			numPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarModule);
+			lblPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarPanel);
+			numPeakPower.Enabled = (prop.PanelType == BaseRoofPanelProperties.RoofPanelType.SolarPanel);
 
 			if (prop.PdfChunk != btnPDF.PdfChunk)
 				btnPDF.PdfChunk = prop.PdfChunk;

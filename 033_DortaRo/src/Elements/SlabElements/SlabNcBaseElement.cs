@@ -210,7 +210,7 @@ namespace DortaRo.Elements.SlabElements
     public override object GetUpdateData(TreeMutationReason reason)
     {
       // Insertion sends no update data; all other reasons pass this element.
-      if (reason == TreeMutationReason.Inserted)
+      if (reason == TreeMutationReason.ElementInserted)
       {
         return null;
       }

@@ -522,8 +522,8 @@ namespace FenviVan.MelvaTix.IxreTia
                 // window's crease instead of the configured width and height.
                 if (timberReplProps.TrimmerJoistRafterHeight)
                 {
-                    woodWidth = win.ParentRoofCrease.GetWoodDimension(RoofComponentType.Rafter, false);
-                    woodHeight = win.ParentRoofCrease.GetWoodDimension(RoofComponentType.Rafter, true);
+                    woodWidth = win.ParentRoofCrease.GetWoodDimension(RoofComponentType.eCut, false);
+                    woodHeight = win.ParentRoofCrease.GetWoodDimension(RoofComponentType.eCut, true);
                 }
 
                 double deltaDown1, deltaDown2, deltaUp1, deltaUp2;
@@ -796,7 +796,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 						switch(p.LocationType)
 						{
-							case ePurlinLocationType.eVertical:
+							case ePurlinLocationType.eOverPitch:
 							default:
 							{
 								double plumbDis2	=	plumbDis / Util.Cos(angle);
@@ -807,7 +807,7 @@ namespace FenviVan.MelvaTix.IxreTia
 								heightAboutWall		=	plumbDis2 + topPoint;
 								break;
 							}
-							case ePurlinLocationType.eRotatedLocal: 
+							case ePurlinLocationType.eOverPurlin: 
 							{
 								heightAboutWall	=	suppHeight + plumbDis / Util.Cos(angle) - groundDist * Util.Tan(angle);
 								break;
@@ -1009,22 +1009,22 @@ namespace FenviVan.MelvaTix.IxreTia
 			double cutAngle		=	90.0f;
 			switch(type)
 			{
-				case eRafterCutType.eRightAngled:
+				case eRafterCutType.eCutPerpPitch:
 				{
 					cutAngle		=	Util.RadiansToDegrees(Pitch) - 90.0f;
 					break;
 				}
-				case eRafterCutType.eVertical:
+				case eRafterCutType.eCutPerpAxis:
 				{
 					cutAngle		=	-90.0f;
 					break;
 				}
-				case eRafterCutType.eHorizontal:
+				case eRafterCutType.eCutParallelAxis:
 				{
 					cutAngle		=	0.0f;
 					break;
 				}
-				case eRafterCutType.eAngleLocal:
+				case eRafterCutType.eCutParallelRafter:
 				{
 					cutAngle		=	-Util.RadiansToDegrees(rafterAngle); 
 					break;
@@ -1114,7 +1114,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
             // Only the lowest crease, whose rafter rests over the inferior purlin and is deeper
             // than the purlin's plumb distance, gets a notched underside.
-            if (infP.LocationType == ePurlinLocationType.eRotatedLocal && rafterBottomHeight > 0.0001f &&	index == 0)
+            if (infP.LocationType == ePurlinLocationType.eOverPurlin && rafterBottomHeight > 0.0001f &&	index == 0)
 			{
                 heightWithInfP = true;
 			}
@@ -1132,9 +1132,9 @@ namespace FenviVan.MelvaTix.IxreTia
 
 			// A second head cut is drawn only if it exists, the first cut is not parallel to the
 			// axis, and material remains below the first cut.
-			if(Rafter.CutType2 != eRafterCutType.eNothing && Rafter.CutType1 != eRafterCutType.eHorizontal && Rafter.Height - dy > 0.001f)
+			if(Rafter.CutType2 != eRafterCutType.eCutNone && Rafter.CutType1 != eRafterCutType.eCutParallelAxis && Rafter.Height - dy > 0.001f)
 			{
-				if(Rafter.CutType2 == eRafterCutType.eHorizontal)
+				if(Rafter.CutType2 == eRafterCutType.eCutParallelAxis)
 				{
 					rotAngle	=	0.0f;
 				}
@@ -1213,7 +1213,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			// A flying ridge on an inner crease ends on the next crease's pitch line. The last
 			// crease of a section uses the opposite crease, and every other case is forced to a
 			// plain vertical cut.
-			if(index + 1 < ParentSection.RoofCreases.Count && this.RafterRidgeType == eRafterRidgeType.eLapJoint)
+			if(index + 1 < ParentSection.RoofCreases.Count && this.RafterRidgeType == eRafterRidgeType.RRT_Flying)
 			{
 				double		height		=	LayerDistance + SectionWidth;
 				l6						=	new Line2(height, 0, height, 1);
@@ -1227,7 +1227,7 @@ namespace FenviVan.MelvaTix.IxreTia
 						lp.y + 1.0f * Util.Sin(a1)));
 				}
 			}
-			else if(oppositeCrease != null && this.RafterRidgeType == eRafterRidgeType.eLapJoint)
+			else if(oppositeCrease != null && this.RafterRidgeType == eRafterRidgeType.RRT_Flying)
 			{
 				double height = LayerDistance + SectionWidth;
 				l6 = new Line2(height, 0, height, 100);
@@ -1244,7 +1244,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			else
 			{
 				// This assignment changes the crease's ridge type as a side effect of drawing.
-				RafterRidgeType				=	eRafterRidgeType.eVertial;
+				RafterRidgeType				=	eRafterRidgeType.RRT_Cut;
 				double height = LayerDistance + SectionWidth - RafterRidgeCutProjection;
 				l6 = new Line2(height, 0.0f, height, 100);
 			}
@@ -1382,7 +1382,7 @@ namespace FenviVan.MelvaTix.IxreTia
 		/// </summary>
 		public	static	Matrix34	GetPurMatrix(TemplatePurlin pur, Crease cr)
 		{
-			if ( pur.LocationType == ePurlinLocationType.eRotatedLocal)
+			if ( pur.LocationType == ePurlinLocationType.eOverPurlin)
 			{
 				pur.AngleX = cr.Pitch;
 			}
@@ -1407,7 +1407,7 @@ namespace FenviVan.MelvaTix.IxreTia
 		/// </summary>
 		public	static	Matrix34	GetPurAxisMatrix(TemplatePurlin pur, Crease cr)
 		{
-			if ( pur.LocationType == ePurlinLocationType.eRotatedLocal)
+			if ( pur.LocationType == ePurlinLocationType.eOverPurlin)
 			{
 				pur.AngleX = cr.Pitch;
 			}
@@ -1496,7 +1496,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 			if(!EavesHeightFix)
 			{
-				if(P.LocationType == ePurlinLocationType.eVertical)
+				if(P.LocationType == ePurlinLocationType.eOverPitch)
 				{
 					suppHeight	=	P.GroundDist * Util.Tan(Pitch) + GetHeightAboutWall() - GetVertWood(P.PlumbDis) - P.Size.y;
 				}
@@ -1507,7 +1507,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			}
 			else
 			{
-				if(P.LocationType == ePurlinLocationType.eVertical)
+				if(P.LocationType == ePurlinLocationType.eOverPitch)
 				{
 					suppHeight	=	EavesHeight + (Overhang + P.GroundDist) * Util.Tan(Pitch) - GetVertWood(P.PlumbDis) - P.Size.y;
 				}
@@ -1635,13 +1635,13 @@ namespace FenviVan.MelvaTix.IxreTia
 				{
 					switch(p.LocationType)
 					{
-						case ePurlinLocationType.eVertical:
+						case ePurlinLocationType.eOverPitch:
 						{
 							double	b	=	(p.SuppHeight + p.Size.y+ GetVertWood(p.PlumbDis) - heightAboutWall)/Util.Tan(Pitch);
 							p.GroundDist	=	b;
 							break;
 						}
-						case ePurlinLocationType.eRotatedLocal:
+						case ePurlinLocationType.eOverPurlin:
 						{
 							double	rafterHeight					=	Util.Tan(Pitch);
 							if(Math.Abs(rafterHeight) < 0.00001f)
@@ -2416,7 +2416,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     return v2;
                 }
-                if (purlin.LocationType == ePurlinLocationType.eVertical)
+                if (purlin.LocationType == ePurlinLocationType.eOverPitch)
                 {
                     // An over-pitch purlin's reference is its top face, at SuppHeight plus its
                     // section height. An over-purlin purlin's reference is its support height. The
@@ -2424,7 +2424,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     v2 = new Vector2(purlin.GroundDist, (purlin.SuppHeight + purlin.Size.y) + offset);
                     return v2;
                 }
-                if (purlin.LocationType == ePurlinLocationType.eRotatedLocal)
+                if (purlin.LocationType == ePurlinLocationType.eOverPurlin)
                 {
                     v2 = new Vector2(purlin.GroundDist, purlin.SuppHeight + offset);
                 }
@@ -2452,12 +2452,12 @@ namespace FenviVan.MelvaTix.IxreTia
                 {
                     return v2;
                 }
-                if (purlin.LocationType == ePurlinLocationType.eVertical)
+                if (purlin.LocationType == ePurlinLocationType.eOverPitch)
                 {
                     v2 = new Vector2(purlin.GroundDist, (purlin.SuppHeight + purlin.Size.y) + offset);
                     return v2;
                 }
-                if (purlin.LocationType == ePurlinLocationType.eRotatedLocal)
+                if (purlin.LocationType == ePurlinLocationType.eOverPurlin)
                 {
                     v2 = new Vector2(purlin.GroundDist, purlin.SuppHeight + offset);
                 }
@@ -3021,23 +3021,23 @@ namespace FenviVan.MelvaTix.IxreTia
 
 				switch(axisType)
 				{
-					case eRoofCreaseAxisType.couplingPurlin:
+					case eRoofCreaseAxisType.eHorizontal:
 					{
 						c.GetAufholzHorizontal(l); break;
 					}
-					case eRoofCreaseAxisType.rafter:
+					case eRoofCreaseAxisType.eRafterEdgeLower:
 					{ 
 						c.GetAufholzVertical(l); break;
 					}
-					case eRoofCreaseAxisType.couplingPurlinDivideAxis:
+					case eRoofCreaseAxisType.eRafterEdgeUpper:
 					{
 						c.GetAufholzVertical2(l); break;
 					}
-					case eRoofCreaseAxisType.battens:
+					case eRoofCreaseAxisType.eWall:
 					{
 						c.GetAufholzPlumb(l); break;
 					}
-					case eRoofCreaseAxisType.trapezProfile:
+					case eRoofCreaseAxisType.eLathing:
 					{
 						if(TrapezCladding.Create)
 						{

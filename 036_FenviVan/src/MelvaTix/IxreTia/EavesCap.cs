@@ -375,11 +375,11 @@ namespace FenviVan.MelvaTix.IxreTia
             double boBaDist = -(pitchBaseLine.GetDistanceTo(tmpPoint)/100);
 
             //Sparren auf First setzen!
-            if ((Rafter.CutType2 != eRafterCutType.eNothing) && 
-                (Rafter.CutType1 != eRafterCutType.eHorizontal) && 
+            if ((Rafter.CutType2 != eRafterCutType.Layer1Dach2First) && 
+                (Rafter.CutType1 != eRafterCutType.First3) && 
                 (Rafter.Height - boBaDist > 0.001))
             {
-                if (Rafter.CutType2 == eRafterCutType.eHorizontal)//Schnitt auf First waagerecht
+                if (Rafter.CutType2 == eRafterCutType.First3)//Schnitt auf First waagerecht
                     TopCutAngle = 0;
                 else
                     TopCutAngle = Util.DegreesToRadians((Util.RadiansToDegrees(this.Pitch)) - (Util.RadiansToDegrees(Rafter.CutAngle2)));
@@ -405,7 +405,7 @@ namespace FenviVan.MelvaTix.IxreTia
             }
             #endregion Unterkante Sparren
             #region Oberkante Sparren
-            if (RafterRidgeType == eRafterRidgeType.eLapJoint)
+            if (RafterRidgeType == eRafterRidgeType.Dach1OnPitch)
             {
                 double clayerSectionWidth = LayerDistance + (SectionWidth);
                 vertLine = new Line2(clayerSectionWidth, 0, clayerSectionWidth, 1);
@@ -424,7 +424,7 @@ namespace FenviVan.MelvaTix.IxreTia
             {
                 // Writes to the crease's own state, so this drawing call has a side effect and
                 // forces the ridge type for later calls.
-                RafterRidgeType = eRafterRidgeType.eVertial;
+                RafterRidgeType = eRafterRidgeType.Dach1OnFirst2;
                 double clayerSectionWidth = LayerDistance + SectionWidth - RafterRidgeCutProjection;
                 vertLine = new Line2(clayerSectionWidth, 0, clayerSectionWidth, 100);
             }

@@ -456,7 +456,7 @@ namespace FenviVan.MelvaTix.IxreTia
             try
             {
                 Crease creaseData = crease.CreaseProperties.Data;
-                creaseData.RafterRidgeType = eRafterRidgeType.eLapJoint;
+                creaseData.RafterRidgeType = eRafterRidgeType.Tan;
 
                 var mat = Matrix34.Invert(creaseData.GetMatrix());
                 var dir = creaseData.CreaseReference.SweepVector.Normalized();

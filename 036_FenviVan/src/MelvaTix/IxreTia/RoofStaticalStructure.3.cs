@@ -61,7 +61,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   if (a.GetRafterHeadPlaneDirs(out xAxis , out zAxis , out yAxis))
                      {
                      cutorg = 0;
-                     if (a.Rafter.CutType1 == Torvolio.CaltaRa.Elements.Roof.eRafterCutType.eVertical)
+                     if (a.Rafter.CutType1 == Torvolio.CaltaRa.Elements.Roof.eRafterCutType.double_parallel_to_plumb)
                         {
                         cutorg = 0;
                         }
@@ -191,7 +191,7 @@ namespace FenviVan.MelvaTix.IxreTia
                   Vector3 dir = new Vector3(b.P2 - (Vector3) b);
                   double ridgeCutProjection = a.ParentSection.RafterRidgeCutProjection;
 
-                  if (a.RafterRidgeType == eRafterRidgeType.eVertial)
+                  if (a.RafterRidgeType == eRafterRidgeType.flat_vertical)
                      {
                      // The flat vertical ridge cut uses a vertical plane through the edge start;
                      // its normal is the edge direction turned 90 degrees in plan, e.g. edge
@@ -201,7 +201,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                      _Place_Saws_With_Normal_Height_On_Purlins(b , c , p , null , ridgeCutProjection , d);
                      }
-                  else if (a.RafterRidgeType == eRafterRidgeType.eLapJoint)
+                  else if (a.RafterRidgeType == eRafterRidgeType.aligned)
                      {
                      _Place_Saws_With_PitchAngle_On_Purlins(a , b , c , d);
                      }

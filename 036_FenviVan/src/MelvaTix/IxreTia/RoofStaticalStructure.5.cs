@@ -242,7 +242,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     bool isUpwardTiePiece = false;
                     // Only sections whose parent is a wall dormer produce upward tie pieces.
                     if ((cache2.mSec1 != null) && (cache2.mSec1.Parent is BaseDormer) &&
-                        (((BaseDormer)cache2.mSec1.Parent).DormerProperties.Typ == eDormerTypes.Shed))
+                        (((BaseDormer)cache2.mSec1.Parent).DormerProperties.Typ == eDormerTypes.Wall))
                     {
                         isUpwardTiePiece = true;
                     }

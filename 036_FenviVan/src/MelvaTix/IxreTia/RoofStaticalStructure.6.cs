@@ -167,12 +167,12 @@ namespace FenviVan.MelvaTix.IxreTia
 						global::Torvolio.CyMath.PlanePN plane2 = null;
 						global::Torvolio.CyMath.PlanePN secondPlane2 = null;
 						double displace1 = 0.0;
-						if (roofCrease1.Rafter.CutType1 == global::Torvolio.CaltaRa.Elements.Roof.eRafterCutType.eHorizontal)
+						if (roofCrease1.Rafter.CutType1 == global::Torvolio.CaltaRa.Elements.Roof.eRafterCutType.HeadSoffitCut)
 						{
 							displace1 = 0.0;
 						}
 						double displace2 = 0.0;
-						if (roofCrease2.Rafter.CutType1 == global::Torvolio.CaltaRa.Elements.Roof.eRafterCutType.eHorizontal)
+						if (roofCrease2.Rafter.CutType1 == global::Torvolio.CaltaRa.Elements.Roof.eRafterCutType.HeadSoffitCut)
 						{
 							displace2 = 0.0;
 						}

@@ -82,7 +82,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 		private CyNcStruct.Lib3D.RayXYZ CreatePurlinAxis(Torvolio.CyMath.Matrix34 matrix, double purLengthIn, int prefix, int index, TemplatePurlin purlin, BaseRoofCrease tagCrease)
 		{
-			if (tagCrease.CreaseProperties.Data.Typ == eCreaseTyp.WingTriangle)
+			if (tagCrease.CreaseProperties.Data.Typ == eCreaseTyp.Top)
 			{
 				return null;
 			}
@@ -120,7 +120,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				Torvolio.CyMath.Vector3 vector = null;
 				Torvolio.CyMath.Vector3 vector2 = null;
 				CyNcStruct.Lib3D.RayXYZ rayXYZ2 = null;
-				if (purlin.Alignment == ePurlinAlignment.eMiddle)
+				if (purlin.Alignment == ePurlinAlignment.Axis)
 				{
 					vector = matrix.MultNormalNotNormalize(rayXYZ.Org);
 					Torvolio.CyMath.PlanePN clipPage = new Torvolio.CyMath.PlanePN(new Torvolio.CyMath.Vector3(), planePN.Normal);

@@ -200,7 +200,7 @@ namespace FenviVan.MelvaTix.IxreTia
 			{
 				// For a barge crease the stored height is kept; all other types take the height
 				// above the wall.
-				if (crease.Typ != eCreaseTyp.Shed)
+				if (crease.Typ != eCreaseTyp.eBarge)
 				{
 					crease.Height = crease.GetHeightAboutWall();
 				}
@@ -565,9 +565,9 @@ namespace FenviVan.MelvaTix.IxreTia
 
 				oppoCrease = this.OppoSection.LastCrease;
 				TemplatePurlin rp = this.RidgePurlin;
-				if(rp.LocationType == ePurlinLocationType.eVertical)
+				if(rp.LocationType == ePurlinLocationType.eInferior)
 				{
-					if(rp.Alignment == ePurlinAlignment.eMiddle)
+					if(rp.Alignment == ePurlinAlignment.eCentred)
 					{
 						rp.GroundDist = thisCrease.LayerDistance + thisCrease.SectionWidth - rp.Size.x / 2;
 						thisCrease.GetSuppHeight(rp);
@@ -748,7 +748,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				TemplatePurlin rp = this.RidgePurlin;
 				
 				double angle = cs.Pitch;
-				if (rp.LocationType == ePurlinLocationType.eVertical)
+				if (rp.LocationType == ePurlinLocationType.eInferior)
 				{
 					return cs.GetHeightAboutWall();
 				}

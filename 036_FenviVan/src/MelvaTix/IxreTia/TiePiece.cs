@@ -479,7 +479,7 @@ namespace FenviVan.MelvaTix.IxreTia
 					{
 						// A purlin set normal to the ground replaces the rafter line with a
 						// vertical line at its inner face, and that line needs no extra offset.
-						if(tp1.LocationType==ePurlinLocationType.eVertical) // horiz.
+						if(tp1.LocationType==ePurlinLocationType.eNormal) // horiz.
 						{
 							lineCrease1 = new Line2(tp1.GroundDist + tp1.Size.x, 0.0,
 								tp1.GroundDist + tp1.Size.x, 200.0);
@@ -493,7 +493,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 						if(iOppIndex!=-1)
 						{
-							if(tp2.LocationType==ePurlinLocationType.eVertical) // horiz.
+							if(tp2.LocationType==ePurlinLocationType.eNormal) // horiz.
 							{
 								lineCrease2 = new Line2(dBaseLength - tp2.GroundDist - tp2.Size.x, 0.0,
 									dBaseLength - tp2.GroundDist - tp2.Size.x, 200.0);
@@ -854,7 +854,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
 					case eTiePieceType.eRidgeStraps:
 						tp = m_crease.ParentSection.RidgePurlin;
-						if(tp.LocationType==ePurlinLocationType.eRotatedGlobal)
+						if(tp.LocationType==ePurlinLocationType.eAbsolut)
 						{
 							// An absolute ridge purlin hangs the straps from the crease top. For
 							// example, a top of 5.0, an offset of 0.5 and a height of 0.12 give
@@ -870,7 +870,7 @@ namespace FenviVan.MelvaTix.IxreTia
 				double maxHeight;		// maximal height
 				double spTrimHeight;	// specified trim height
 				
-				if(tp.LocationType==ePurlinLocationType.eRotatedGlobal)
+				if(tp.LocationType==ePurlinLocationType.eAbsolut)
 				{
 					// For a purlin perpendicular to the rafter, the base drops by width·sin(pitch)
 					// and the depth becomes depth·sin(pitch). In that case "between" centres the

@@ -151,7 +151,7 @@ namespace DortaRo.Elements
         public override object GetUpdateData(TreeMutationReason reason)
         {
             // Posture changes send no update data to tree dependants.
-            if (reason == TreeMutationReason.Transformed)
+            if (reason == TreeMutationReason.posture)
                 return null;
 
             return this;

@@ -72,7 +72,7 @@ namespace Torvolio.CaltaRa
                             BaseFoundation f = op as BaseFoundation;
                             // The guid check keeps a slab from being clipped against itself when
                             // the same foundation is in both lists.
-                            if (f != null && bearer.ObjectGuid != f.ObjectGuid && f.FoundationProps.FoundationType == FoundationType.BasePlate)
+                            if (f != null && bearer.ObjectGuid != f.ObjectGuid && f.FoundationProps.FoundationType == FoundationType.Slab)
                             {
                                 bearer.ClipAgainstSolids(op.Solids);
                             }

@@ -694,7 +694,7 @@ namespace Torvolio.CaltaRa
 			// Without a story, the drop level is the foil's own plane height.
 			if ( m_Story == null ) return WorkingPlane.PlanePoint.z;
 
-			return m_Story.LevelAtPos( point, bottom ? StoryLevelType.BottomLevel : StoryLevelType.FinishedCeiling, false );
+			return m_Story.LevelAtPos( point, bottom ? StoryLevelType.BottomLevel : StoryLevelType.TopLevel, false );
 		}
 
 		/// <summary>Adjusts the level of the foil.</summary>

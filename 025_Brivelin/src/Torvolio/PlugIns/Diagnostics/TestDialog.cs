@@ -1096,7 +1096,7 @@ namespace Torvolio.PlugIns.Diagnostics
                 var wallB = document.FindBaseObjectByGuid(intersectionWall.WallGuid) as BaseWall;
                 if (wallB != null)
                 {
-                    if (intersectionWall.Location == IntersectionLocation.Beginning)
+                    if (intersectionWall.Location == IntersectionLocation.Start)
                     {
                         var inters = wallB.CenterLine.Intersection(wallA.CenterLine);
                         if (inters.IsIntersecting && inters.Intersection3 != null &&
@@ -1117,7 +1117,7 @@ namespace Torvolio.PlugIns.Diagnostics
                             break;
                         }
                     }
-                    else if (intersectionWall.Location == IntersectionLocation.End)
+                    else if (intersectionWall.Location == IntersectionLocation.Finish)
                     {
                         var inters = wallB.CenterLine.Intersection(wallA.CenterLine);
                         if (inters.IsIntersecting && inters.Intersection3 != null &&

@@ -107,7 +107,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
     public override object GetUpdateData(TreeMutationReason reason)
     {
-      if (reason == TreeMutationReason.Changed)
+      if (reason == TreeMutationReason.Model)
       {
         return null;
       }
@@ -665,7 +665,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     }
     public override object GetRebuildElement(object sender, TreeMutationReason reason)
     {
-      if (reason == TreeMutationReason.Changed)
+      if (reason == TreeMutationReason.Model)
       {
         // A model-driven rebuild marks the owning beam area as manually changed.
         BaseBeamArea beamArea = Parent as BaseBeamArea;

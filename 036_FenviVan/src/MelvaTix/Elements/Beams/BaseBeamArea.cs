@@ -204,7 +204,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     public override object GetUpdateData(TreeMutationReason reason)
     {
       // Transformations return no update data, so a move does not trigger a rebuild of the area.
-      if (reason == TreeMutationReason.Transformed)
+      if (reason == TreeMutationReason.Transformation)
       {
         return null;
       }
@@ -221,9 +221,9 @@ namespace FenviVan.MelvaTix.Elements.Beams
       {
         // Inside a crease, update and rebuild go to the enclosing roof shape when there is one,
         // otherwise to the crease; undo keeps the default delegates.
-        if (reason != TreeMutationReason.ExChanged)
+        if (reason != TreeMutationReason.Undo)
         {
-          if (reason == TreeMutationReason.Changed)
+          if (reason == TreeMutationReason.Update)
           {
             var shape = crease.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
             Tree.SetUndoEntryDelegate = this;

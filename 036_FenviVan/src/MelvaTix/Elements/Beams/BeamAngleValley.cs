@@ -327,7 +327,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
       #region set the delegates
 
-      if (reason == TreeMutationReason.Changed)
+      if (reason == TreeMutationReason.Building3D)
       {
         base.InitDelegates(reason);
       }

@@ -99,7 +99,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             // A replacement rebuild marks this trimmer's side as hand edited before the base class
             // builds the element. The flag is then already on the opening when the rebuild reads
             // it.
-            if (reason == Torvolio.CaltaRa.Elements.TreeMutationReason.ExChanged)
+            if (reason == Torvolio.CaltaRa.Elements.TreeMutationReason.Replacement)
             {
                 this.SetGeometricManuelFlags(true);
             }

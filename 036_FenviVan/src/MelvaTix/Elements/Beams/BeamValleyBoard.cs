@@ -170,7 +170,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 			BaseRoofShape baseRoofShape = base.FindParent(typeof(BaseRoofShape)) as BaseRoofShape;
 			if (baseRoofShape != null)
 			{
-				if (reason == TreeMutationReason.Inserted)
+				if (reason == TreeMutationReason.eStandAloneNew)
 				{
 					base.InitDelegates(reason);
 					return;

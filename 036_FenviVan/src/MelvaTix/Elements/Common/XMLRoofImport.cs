@@ -300,7 +300,7 @@ if (xRoofElement == null)
                 Vector2 p1 = new Vector2();
                 Vector2 p2 = new Vector2();
                 eWallOrientation eOrientation = eWallOrientation.left;
-                WallType eWallType = WallType.Outer;
+                WallType eWallType = WallType.Exterior;
 
                 XmlNode xmlWallX1 = xmlWallNode.Attributes.GetNamedItem("x1");
                 if (xmlWallX1 != null) p1.x = double.Parse(xmlWallX1.Value);

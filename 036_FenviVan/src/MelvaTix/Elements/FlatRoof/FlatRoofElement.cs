@@ -437,7 +437,7 @@
                     var root = GetRoot();
                     if (ReferenceEquals(this, root))
                     {
-                        var updateData = GetUpdateData(TreeMutationReason.Changed);
+                        var updateData = GetUpdateData(TreeMutationReason.MutationInit);
                         UpdateTree(Document.UndoMode.None, updateData, false, true, false);
                     }
                     else

@@ -267,9 +267,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 base.InitDelegates(reason);
                 return;
             }
-            if (reason != TreeMutationReason.Inserted)
+            if (reason != TreeMutationReason.CopyElement)
             {
-                if (reason == TreeMutationReason.Inserted)
+                if (reason == TreeMutationReason.Insert)
                 {
                     SetSectionCoordinates(FindParent(typeof(BaseRoofSection)) as BaseRoofSection);
                     Tree.SetGetUpdateDataDelegate = this;

@@ -802,8 +802,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 var crease = this.CreaseProperties.Data;
 
                 // type 1 and 2 are insulation on the roof and gratter suport
-                if (crease.Typ == eCreaseTyp.WingArc 
-                    || crease.Typ == eCreaseTyp.WingEyebrow) return;
+                if (crease.Typ == eCreaseTyp.Insulation 
+                    || crease.Typ == eCreaseTyp.GratterSupport) return;
 
                 var keep = 0;
                 var battens = this.FindChildren(typeof(K), false);

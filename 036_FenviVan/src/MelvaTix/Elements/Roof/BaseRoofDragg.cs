@@ -302,7 +302,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
                dragg.multiTool3D = theTool;
                dragg.Parent = parentCrease;
                if (System.Windows.Forms.DialogResult.OK == dragg.ShowDialog(Torvolio.CyCore.Application.MDIParent as System.Windows.Forms.IWin32Window)) {
-                  parentCrease.InitDelegates(TreeMutationReason.Inserted);
+                  parentCrease.InitDelegates(TreeMutationReason.Fill);
                   parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
                   return true;
                }
@@ -352,7 +352,7 @@ namespace FenviVan.MelvaTix.Elements.Roof {
             if ((object)dragg != null) {
                dragg.multiTool3D = null;
                dragg.Parent = parentCrease;
-               parentCrease.InitDelegates(TreeMutationReason.Inserted);
+               parentCrease.InitDelegates(TreeMutationReason.Fill);
                parentCrease.InsertBough(dragg, Document.UndoMode.CreateItem);
                (parentCrease.FindParent(typeof(BaseRoofShape))as BaseRoofShape).UpdateTree();
                return true;

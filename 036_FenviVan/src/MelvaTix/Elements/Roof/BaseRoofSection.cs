@@ -94,7 +94,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                     // The purlin plumb offset is the ridge beam height minus the default kerf
                     // depth. For example, 0.20 - 0.03 gives 0.17. The same value goes to the
                     // inferior purlin, the ridge purlin and every template purlin of each crease.
-                    double val = dummy.GetWoodDimension(RoofComponentType.RidgePurlin, true) - props.DefaultKerfDepth;
+                    double val = dummy.GetWoodDimension(RoofComponentType.RidgeBeam, true) - props.DefaultKerfDepth;
                     section.InferiorPurlin.PlumbDis = val;
                     section.RidgePurlin.PlumbDis = val;
 
@@ -110,9 +110,9 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             // Only the crease equal to LastCrease gets the ridge beam above the
                             // middle. Every other crease is set flush.
                             if (crease.Equals(section.LastCrease))
-                                crease.RafterRidgeType = eRafterRidgeType.eLapJoint;
+                                crease.RafterRidgeType = eRafterRidgeType.eRidgeBeamAboveMiddle;
                             else
-                                crease.RafterRidgeType = eRafterRidgeType.eVertial;
+                                crease.RafterRidgeType = eRafterRidgeType.eRidgeBeamFlush;
 
                             crease.TiePieces.Clear();
 
@@ -124,7 +124,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             {
                                 // With purlins in use, the first crease that has any purlin takes
                                 // the collar beam, whatever its height.
-                                if (dummy.IsComponentUsed(RoofComponentType.CentrePurlin) && crease.Purlins.Count > 0)
+                                if (dummy.IsComponentUsed(RoofComponentType.Purlin) && crease.Purlins.Count > 0)
                                 {
                                     newCollarBeam = true;
                                 }
@@ -154,16 +154,16 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                     // at its constructor default.
                                     switch (dummy.CollarBeamOpt)
                                     {
-                                        case eCollarBeamPos.Central:
+                                        case eCollarBeamPos.eMiddle:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eMiddle;
                                             break;
-                                        case eCollarBeamPos.BothSides:
+                                        case eCollarBeamPos.eDoubleSided:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eDoubleSided;
                                             break;
-                                        case eCollarBeamPos.Left:
+                                        case eCollarBeamPos.eLeft:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eLeft;
                                             break;
-                                        case eCollarBeamPos.Right:
+                                        case eCollarBeamPos.eRight:
                                             crease.TiePieces[0].Alignment = eTiePieceAlignment.eRight;
                                             break;
                                     }

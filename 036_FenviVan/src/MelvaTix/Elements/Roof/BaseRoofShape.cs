@@ -273,7 +273,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                 {
                     // NOMUTATION returns false in both branches, so the caller falls back to the
                     // default delegates.
-                    if (reason == TreeMutationReason.None)
+                    if (reason == TreeMutationReason.NOMUTATION)
                     {
                         return false;
                     }
@@ -288,7 +288,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             // default to the shape as root
 
-            if (reason == TreeMutationReason.None)
+            if (reason == TreeMutationReason.NOMUTATION)
             {
                 return false;
             }
@@ -454,7 +454,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
         public override void TransformedTree()
         {
             base.TransformedTree();
-            AECElement root = Tree.GetRebuildElement(TreeMutationReason.Changed) as AECElement;
+            AECElement root = Tree.GetRebuildElement(TreeMutationReason.USERACTION) as AECElement;
             if (root != null)
             {
                 // The tree is rebuilt here only when this roof is not itself the rebuild root,
@@ -1920,7 +1920,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
             try
             {
                 Solid returnSolid = base.CreateInverseRoofSolid(toTop, roofLayer,
-                    eRoofSolidDormerType.onlyRoofSurfaces, matID, matID, 0);
+                    eRoofSolidDormerType.eRoofSolidWithoutDormer, matID, matID, 0);
                 SolidObjCollection solidObjList = new SolidObjCollection();
                 bool tryAgain = false;
                 BaseObjectCollList dormerList = FindChildren(typeof(BaseDormerShape), true);
@@ -1948,7 +1948,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                         roofLayer.Min.z--;
                         roofLayer.Max.z++;
                         Solid subSolid = dormer.CreateInverseRoofSolid(toTop, roofLayer,
-                            eRoofSolidDormerType.onlyDormers, matID, matID, tryAgain ? 0.001 : 0);
+                            eRoofSolidDormerType.eRoofSolidOnlyDormer, matID, matID, tryAgain ? 0.001 : 0);
                         roofLayer.Min.z++;
                         roofLayer.Max.z--;
                         // The backup clone is never used to restore the solid; it is only
@@ -1967,7 +1967,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                                 subSolid.Dispose();
                                 returnSolid.Dispose();
                                 returnSolid = base.CreateInverseRoofSolid(toTop, roofLayer,
-                                    eRoofSolidDormerType.onlyRoofSurfaces, matID, matID, 0.001);
+                                    eRoofSolidDormerType.eRoofSolidWithoutDormer, matID, matID, 0.001);
                                 continue;
                             }
                         }
@@ -2328,11 +2328,11 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
             // Delegates are set up again before surfaces and the tree are rebuilt after the
             // mirror.
-            this.InitDelegates(TreeMutationReason.Transformed);
+            this.InitDelegates(TreeMutationReason.REQUEST_FROM_BEAM);
             RebuildSurfaces(true);
             ConstructSolidGeometryEx(true, false);
 
-            object updateData = this.GetUpdateData(TreeMutationReason.Transformed);
+            object updateData = this.GetUpdateData(TreeMutationReason.REQUEST_FROM_BEAM);
             this.UpdateTree(Document.UndoMode.None, updateData, false, true, false);
         }
 
@@ -4179,7 +4179,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
                             Matrix4.Decompose(parentGroup.Transformation.Matrix, translation, HKScale, rotation, scale);
                             {
                                 Transform(parentGroup.Transformation.Matrix, false);
-                                GetUpdateData(TreeMutationReason.Transformed);
+                                GetUpdateData(TreeMutationReason.REQUEST_FROM_BEAM);
                             }
                             
                         }

@@ -333,7 +333,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 			if (!p.IsFreeTimberWork)
 			{
 				FenviVan.MelvaTix.IxreTia.Crease defaultCrease = p.DefaultCrease as FenviVan.MelvaTix.IxreTia.Crease;
-				bool ct = defaultCrease.IsComponentUsed(RoofComponentType.CollarBeam);
+				bool ct = defaultCrease.IsComponentUsed(RoofComponentType.eCollarBeam);
 
 				foreach (BaseRoofSection section in this.FindChildren(typeof(BaseRoofSection), true))
 				{
@@ -357,7 +357,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 								{
 									TemplatePurlin p2 = currentCrease.Purlins[i];
 									if (null != p2)
-										p2.ToCreate = defaultCrease.IsComponentUsed(RoofComponentType.CentrePurlin);
+										p2.ToCreate = defaultCrease.IsComponentUsed(RoofComponentType.ePurlin);
 								}
 							}
 
@@ -376,13 +376,13 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
 							switch (defaultCrease.CollarBeamOpt)
 							{
-								case eCollarBeamPos.BothSides:
+								case eCollarBeamPos.eTwoBeamSides:
 									cBeam.Alignment = eTiePieceAlignment.eDoubleSided;
 									break;
-								case eCollarBeamPos.Left:
+								case eCollarBeamPos.eBeamLeft:
 									cBeam.Alignment = eTiePieceAlignment.eLeft;
 									break;
-								case eCollarBeamPos.Right:
+								case eCollarBeamPos.eBeamRight:
 									cBeam.Alignment = eTiePieceAlignment.eRight;
 									break;
 								default:
@@ -394,8 +394,8 @@ namespace FenviVan.MelvaTix.Elements.Roof
 							cBeam.LapDepth = 0.0;
 							cBeam.PurlinIndex = 0;
 							cBeam.SupportHeight = defaultCrease.CollarBeamHeightBE;
-							cBeam.Width = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, false);
-							cBeam.Height = defaultCrease.GetWoodDimension(RoofComponentType.CollarBeam, true);
+							cBeam.Width = defaultCrease.GetWoodDimension(RoofComponentType.eCollarBeam, false);
+							cBeam.Height = defaultCrease.GetWoodDimension(RoofComponentType.eCollarBeam, true);
 						}
 					}
 				}
@@ -660,14 +660,14 @@ namespace FenviVan.MelvaTix.Elements.Roof
 				// With SkipDormers, creases under dormers are left out. UseGlobalCoordinates
 				// raises clones by the story level; otherwise the stored surfaces are returned
 				// themselves rather than copies.
-				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.NoDormer))
+				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.SkipDormers))
 					roofCreaseList = this.FindChildren(typeof(BaseRoofCrease), true, typeof(BaseDormer));
 				else
 					roofCreaseList = this.FindChildren(typeof(BaseRoofCrease), true);
 
 				Poly3List polyList = new Poly3List();
 				Matrix34 trafo = null;
-				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.GlobalCoordinates))
+				if (FlagSet.AnyFlagsSet(surfaceFlags, RoofStyleBaseProperties.RoofSurfaceFlags.UseGlobalCoordinates))
 					trafo = Matrix34.Translation(0, 0, GetLevelZ());
 
 				foreach (BaseRoofCrease bar in roofCreaseList)

@@ -169,7 +169,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 						BaseRoofWindow baseRoofWindow = (cyRoofSurface2 != null) ? (cyRoofSurface2.Tag as BaseRoofWindow) : null;
 						if (baseRoofWindow != null)
 						{
-							Poly3 openingPoly = baseRoofWindow.GetOpeningPoly3(BaseOpening.OpeningContourType.Outside);
+							Poly3 openingPoly = baseRoofWindow.GetOpeningPoly3(BaseOpening.OpeningContourType.World);
 							if (openingPoly != null && openingPoly.Points.Count > 2)
 							{
 								viewMan.InsertPoly3Ex(this, new Poly3Ex(openingPoly), lineProps, fillProps, V2DObjectBehaviorFlags.AddToTopView | V2DObjectBehaviorFlags.AddToSection);

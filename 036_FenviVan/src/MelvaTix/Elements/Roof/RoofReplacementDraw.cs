@@ -351,7 +351,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 							CyRoofLayerProperties layerProp = new CyRoofLayerProperties();
 							layerProp.claddingLayer = false;
 							layerProp.withWallDistances = true;
-							RoofSolidHelpElement rs = new RoofSolidHelpElement(eRoofSolidTyp.AboveConstructionLayer
+							RoofSolidHelpElement rs = new RoofSolidHelpElement(eRoofSolidTyp.ConstructionLayerSolid
 								, (Solid)null
 								, layerProp
 								, roofProp_Def_Crease_ConstrTh

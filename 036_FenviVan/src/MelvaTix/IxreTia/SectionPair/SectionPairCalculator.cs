@@ -522,7 +522,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 		{
 			if (sec == null)
 				return;
-			if ((sec.Edge.CreateProjectionEdge) && (sec.InferiorPurlin.LocationType == ePurlinLocationType.eRotatedLocal))
+			if ((sec.Edge.CreateProjectionEdge) && (sec.InferiorPurlin.LocationType == ePurlinLocationType.eAbove))
 			{
 				Poly2 projectEdgePoly = new Poly2();
 				Poly2 screwHole1 = new Poly2();
@@ -611,7 +611,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				{
 					if (CreIndex == 0 && purlinCounter1 == 0)
 					{
-						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eTopSide)
+						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eAbove)
 						{
 							DrawInferiorPurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -620,7 +620,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 					}
 					else
 					{
-						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eTopSide)
+						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eAbove)
 						{
 							DrawCentrePurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -639,7 +639,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				{
 					if (CreIndex == 0 && purlinCounter1 == 0)
 					{
-						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eDoubleSide)
+						if (s.InferiorPurlin.BurrType == ePurlinBurrType.eBelow)
 						{
 							DrawInferiorPurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -648,7 +648,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 					}
 					else
 					{
-						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eDoubleSide)
+						if (cr.Purlins[purlinCounter2].BurrType == ePurlinBurrType.eBelow)
 						{
 							DrawCentrePurlin(p, transparent, p.Points[0].Tag as TemplatePurlin);
 							DrawCrossOverPolyline(p, transparent);
@@ -745,13 +745,13 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 			switch (locationType)
 			{
-				case ePurlinLocationType.eVertical:
+				case ePurlinLocationType.eDefault:
 					wallPoly.Points.Add(new Vector2(0, 0));
 					wallPoly.Points.Add(new Vector2(0, suppHeight));
 					wallPoly.Points.Add(new Vector2(jambDist, suppHeight));
 					wallPoly.Points.Add(new Vector2(jambDist, 0));
 					break;
-				case ePurlinLocationType.eRotatedLocal:
+				case ePurlinLocationType.eAbove:
 				{
 					double pitchAngle = purlinAngle;
 					// The perpendicular lies 90 degrees below the purlin angle; the wall runs from
@@ -822,7 +822,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				DrawRidgePurlin(sec, Color.Orange, transparent);
 			}
 
-			if (((sec.RidgePurlin.BurrType == ePurlinBurrType.eNothing) && enableActiveTracking) && (!sec.Mirroring) && (sec.OppoSection != null))
+			if (((sec.RidgePurlin.BurrType == ePurlinBurrType.eNone) && enableActiveTracking) && (!sec.Mirroring) && (sec.OppoSection != null))
 			{
 				DrawRidgePurlin(sec, Color.Orange, transparent);
 			}
@@ -852,7 +852,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 			if (sec.Mirroring && (sec.OppoSection != null))
 			{
-				if ((sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.eDoubleSide) && enableActiveTracking)
+				if ((sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.eBelow) && enableActiveTracking)
 					DrawRidgePurlin(sec.OppoSection, Color.Orange, transparent);
 			}
 
@@ -1248,7 +1248,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 				if (ret && parentRoof!=null)
 				{
 					Crease cr = mSecLeft.RoofCreases[0] as Crease;
-					if (cr.Typ == Torvolio.CaltaRa.Elements.Roof.eCreaseTyp.Shed)
+					if (cr.Typ == Torvolio.CaltaRa.Elements.Roof.eCreaseTyp.eVerg)
 					{
 						cr.JointedCrease = null;
 						Vector2 ptStart = new Vector2();

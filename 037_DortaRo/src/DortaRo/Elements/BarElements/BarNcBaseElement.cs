@@ -141,7 +141,7 @@ namespace DortaRo.Elements.BarElements
         {
             // For a plain update no undo data is returned. Any other reason hands back the element
             // itself as the undo snapshot.
-            if (reason == TreeMutationReason.Changed)
+            if (reason == TreeMutationReason.Update)
                 return null;
             return this;
         }

@@ -1438,7 +1438,7 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     foreach (RoofSection loPropSection in loStyleProps.RoofSections)
                     {
-                        loPropSection.Type = RoofSectionType.Hipped;
+                        loPropSection.Type = RoofSectionType.AsymmetricalDoublePitch;
                         loPropSection.RoofCreases[0].Height = 0;
                         // A type change resets every section to an asymmetric double pitch at
                         // height 0, with a pitch of pi/4 (45 degrees) and an overhang of 0.5. Hall
@@ -1610,13 +1610,13 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     foreach (RoofSection loPropSection in loStyleProps.RoofSections)
                     {
-                        loPropSection.Type = RoofSectionType.GableEnd;
+                        loPropSection.Type = RoofSectionType.Symmetrical;
                     }
                     if (typeChanged)
                         numPitch.Value = loNewRoofData.AttikaRoof ? loNewRoofData.AttikaRoofPitch : loNewRoofData.HallPitch;
                 }
                 loStyleProps.RoofSections[lnMainSectionIndex].Type =
-                    RoofSectionType.Hipped;
+                    RoofSectionType.AsymmetricalDoublePitch;
                 
                 if (typeChanged)
                     numOverhang.Value = loStyleProps.RoofSections[lnMainSectionIndex].RoofCreases[0].Overhang;

@@ -1120,20 +1120,20 @@ namespace Torvolio.PlugIns.StartWizard
                 crease.Pitch = roofShapeProps.TrussPitchTopEdge;
             }
 
-            crease.SetComponentUsed(RoofComponentType.CollarBeam, false);
-            crease.SetComponentUsed(RoofComponentType.Rafter, true);
+            crease.SetComponentUsed(RoofComponentType.HallPurlin, false);
+            crease.SetComponentUsed(RoofComponentType.Purlin, true);
             crease.ParentSection.InferiorPurlin.ToCreate = true;
 
-            crease.SetComponentUsed(RoofComponentType.CentrePurlin, false);
-            crease.SetComponentUsed(RoofComponentType.RidgePurlin, false);
+            crease.SetComponentUsed(RoofComponentType.MiddlePurlin, false);
+            crease.SetComponentUsed(RoofComponentType.Eaves, false);
 
             roofShapeProps.TrussE = specialCladdingData.TrussE;
             roofShapeProps.TrussE1 = specialCladdingData.TrussE1;
 
-            crease.Rafter.CutType1 = eRafterCutType.eRightAngled;
-            crease.Rafter.CutType2 = eRafterCutType.eVertical;
+            crease.Rafter.CutType1 = eRafterCutType.ToCenter;
+            crease.Rafter.CutType2 = eRafterCutType.Cutted;
 
-            crease.RafterRidgeType = eRafterRidgeType.eLapJoint;
+            crease.RafterRidgeType = eRafterRidgeType.RafterPlusHeight;
             crease.RafterRidgeCutProjection = 0.0;
 
             crease.HallPurlins.CircaPurlinDistance = rafterDistance;
@@ -1179,7 +1179,7 @@ namespace Torvolio.PlugIns.StartWizard
                 {
                     // In hall construction, straight sections get height 0 and all other section
                     // types the fixed HallConstructionHeight, ignoring the crease info height.
-                    roofCrease.Height = (roofCrease.ParentSection.Type == RoofSectionType.GableEnd) ? 0 : HallConstructionHeight;
+                    roofCrease.Height = (roofCrease.ParentSection.Type == RoofSectionType.Straight) ? 0 : HallConstructionHeight;
                 }
                 else
                 {

@@ -49,7 +49,9 @@ namespace Torvolio.CaltaRa.Elements
         public enum AreaType
         {
             ContactArea,
-            SurfaceArea
+            SurfaceArea,
+            // The first commit's callers name these; each has its own value.
+            Contact, Surface, CrossSection, Lateral,
         }
 
 

@@ -1127,7 +1127,7 @@ namespace Torvolio.CaltaRa.Elements
         private void CreateFrameSolids()
         {
             BaseDoorProperties doorProps = DoorProps;
-            if (doorProps.FrameType == DoorFrameType.None || elementContour == null)
+            if (doorProps.FrameType == DoorFrameType.NoFrame || elementContour == null)
                 return;
             BaseOpeningProperties openingProps = OpeningProps;
 

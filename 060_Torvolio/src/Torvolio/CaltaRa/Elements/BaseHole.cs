@@ -277,7 +277,7 @@ namespace Torvolio.CaltaRa.Elements
 			if (vmtv != null)
 			{
 				//Standard opening Insertion
-				if (HoleProps.HoleType == HoleType.Wall)
+				if (HoleProps.HoleType == HoleType.Standard)
 				{
 					Poly3 poly = GetTopViewPoly();
 					if (ShowMeasure)
@@ -487,7 +487,7 @@ namespace Torvolio.CaltaRa.Elements
 		public override Poly3 GetTopViewPoly()
 		{
 			BaseHoleProperties holeProp = this.HoleProps;
-			if (holeProp == null || holeProp.HoleType == HoleType.Wall)
+			if (holeProp == null || holeProp.HoleType == HoleType.Standard)
 			{
 				return base.GetTopViewPoly();
 			}
@@ -788,7 +788,7 @@ namespace Torvolio.CaltaRa.Elements
             if (Foil != null)
             {
                 Vector3 pos = transformation.ExtractTranslate();
-                if (props.HoleType == HoleType.Wall)
+                if (props.HoleType == HoleType.Standard)
                 {
                     // Parapet equals the hole centre z minus half its height minus the foil plane
                     // z. For example, centre 1.5, Height 1 and plane 0 give a parapet of 1.0. The

@@ -2124,7 +2124,7 @@ namespace Torvolio.CaltaRa.Elements
 		                                                        PredefinedRepresentationType repType, LineProperties lineProps, bool leftHinge,
 		                                                        bool doubleLeaf, bool doubleLineDoor, double lineDistance)
 		{
-			if (repType == PredefinedRepresentationType.Default)
+			if (repType == PredefinedRepresentationType.None)
 			{
 				return;
 			}
@@ -3811,6 +3811,8 @@ namespace Torvolio.CaltaRa.Elements
 			Inside = 0,
 			Outside = 1,
 			Element = 2,
+			// The first commit's callers name these; each has its own value.
+			ExtRec, Outer, Structural, World,
 		}
 
 		#endregion

@@ -39,7 +39,9 @@ namespace Torvolio.CaltaRa.Elements
             /// <summary>
             /// A double leaf door.
             /// </summary>
-            DoubleLeaf
+            DoubleLeaf,
+            // The first commit's callers name these; each has its own value.
+            OpeningSingleLock, Window,
         }
         #endregion
 

@@ -208,7 +208,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
                 
                 // Pole aus CYG laden
-                if (defaultSegment.Pole.ProfileType == ProfileType.Object3D)
+                if (defaultSegment.Pole.ProfileType == ProfileType.FromObjectFile)
                 {
                     ISceneNode poleNode = defaultSegment.Pole.LoadPoleNode(defaultSegment.SegmentLine, false);
                     if (poleNode != null)
@@ -227,7 +227,7 @@ namespace Torvolio.CaltaRa.Elements
                 }
                 if (defaultSegment.Filling.FillingType == FillingType.Grid || defaultSegment.Filling.FillingType == FillingType.Horizontal)
                 {
-                    if (defaultSegment.Filling.VerticalGrid.ProfileType == ProfileType.Object3D)
+                    if (defaultSegment.Filling.VerticalGrid.ProfileType == ProfileType.FromObjectFile)
                     {
                         if (defaultSegment.UserChanged || // Alle Stäbe benutzerdefiniert,Aber das übergebene Material steht
                             // auf Default Material. Also muss...
@@ -250,7 +250,7 @@ namespace Torvolio.CaltaRa.Elements
 
                 if (defaultSegment.Filling.FillingType == FillingType.Grid || defaultSegment.Filling.FillingType == FillingType.Vertical)
                 {
-                    if (defaultSegment.Filling.HorizontalGrid.ProfileType == ProfileType.Object3D)
+                    if (defaultSegment.Filling.HorizontalGrid.ProfileType == ProfileType.FromObjectFile)
                     {
                         foreach (ISceneNode node in defaultSegment.LoadStabs(true, null, props.PlaneType, defaultSegment.SegmentLine.p1.z, props.WithHandrail, changeScale))
                             transferNode.AddChild(node);
@@ -631,7 +631,7 @@ namespace Torvolio.CaltaRa.Elements
             SolidCollList solids = new SolidCollList();
             Poly3 sweepPoly = new Poly3(new Poly3() { Points = { new Vector3(centerLine.p1), new Vector3(centerLine.p2) } });
 
-            SegmentPosition position = segment.IsLastSegment ? SegmentPosition.LastInPath : segment.LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Inside;
+            SegmentPosition position = segment.IsLastSegment ? SegmentPosition.EndSegment : segment.LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Normal;
 
             // Den Pole-Offset für den Füllungsstab bestimmen.
             double poleS = props.PoleOptions != (PoleSettings)0 ? (segment.Pole.Size.x) : 0;
@@ -712,7 +712,7 @@ namespace Torvolio.CaltaRa.Elements
                             sweepPoly.FirstPoint.z = sweepPoly.LastPoint.z;
                     }
 
-                    if (vGrid.ProfileType != ProfileType.Object3D)
+                    if (vGrid.ProfileType != ProfileType.FromObjectFile)
                     {
                         solids.AddRange(vGrid.BuildHorizontalBars(centerLine, position, !(props.PlaneType == PathPlaneType.FollowTerrain)));
                     }
@@ -813,7 +813,7 @@ namespace Torvolio.CaltaRa.Elements
                         sweepPoly.Extend(-offsetX, -offsetX);
                         sweepPoly = vGrid.GetHorizontalSweepPath(centerLine, swapUpDown, false, position, false);
 
-                        if (sweepPoly != null && vGrid.ProfileType != ProfileType.Object3D)
+                        if (sweepPoly != null && vGrid.ProfileType != ProfileType.FromObjectFile)
                         {
                             foreach (double value in vGrid.BarPositions)
                             {
@@ -841,7 +841,7 @@ namespace Torvolio.CaltaRa.Elements
             // Poles are built when poles are enabled or this segment places a pole at either end.
             if ((props.PoleOptions.HasFlag(PoleSettings.WithPoles)||leftPole||rightPole) && !(props.UseSegmentObject3D))
             {
-                if (segment.Pole != null && segment.Pole.ProfileType != ProfileType.Object3D)
+                if (segment.Pole != null && segment.Pole.ProfileType != ProfileType.FromObjectFile)
                 {
                     Poly3 poleBox = new Poly3(segment.Pole.GetProfilePoly(false));
                     poleBox.RemoveDuplicates();
@@ -907,19 +907,19 @@ namespace Torvolio.CaltaRa.Elements
                         Poly2 baseBox = new Poly2(poleBox, AxisType.Z);
                         switch (segment.Pole.BaseType)
                         {
-                            case ProfileType.Rect:
+                            case ProfileType.Rectangle:
                                 baseBox = new Rect2(new Vector2(-box.x / 2, -box.y / 2), box.x, box.y).CreatePolygon();
                                 if (!segment.Pole.FixedAtWall)
                                     baseBox.Translate(new Vector2(poleBox.GetCenter()));
                                 break;
-                            case ProfileType.Circle:
+                            case ProfileType.Ellipse:
                                 baseBox = new Ellipse2(segment.Pole.FixedAtWall ?
                                     new Vector2() : baseBox.GetCenter(), box.x / 2, box.y / 2).Discretize(32, true);
                                 baseBox.RemoveDuplicates();
                                 baseBox.RemoveUnnecessaryPoints();
                                 baseBox.Closed = true;
                                 break;
-                            case ProfileType.Profile2:
+                            case ProfileType.Polygon:
                                 break;
                         }
                         baseBox.Winding = CyMath.Util.WindingRule.Clockwise;
@@ -1178,7 +1178,7 @@ namespace Torvolio.CaltaRa.Elements
             }
 
             //Befestigung
-            if (solidFilling.FastenerLayout != FastenerType.None || solidFilling.FrameLayout == FrameType.Default)
+            if (solidFilling.FastenerLayout != FastenerType.NoFastener || solidFilling.FrameLayout == FrameType.Default)
             {
                 Line3 solidSegment = new Line3(fLine);
                 if (segment.LastInRow) solidSegment.Extend(0, segment.Pole.Width / 2);
@@ -1482,7 +1482,7 @@ namespace Torvolio.CaltaRa.Elements
                                     ((segment.Filling.FillingType == FillingType.Vertical)) ?
                                     props.DefaultSegment.Filling.HorizontalGrid : null;
 
-                                if (vert != null && vert.ProfileType == ProfileType.Object3D)
+                                if (vert != null && vert.ProfileType == ProfileType.FromObjectFile)
                                 {
                                     if (vBase != null && vBase.ObjectFile != null)
                                         if (segment.UserChanged || // Alle Stäbe benutzerdefiniert,Aber das übergebene Material steht
@@ -1512,7 +1512,7 @@ namespace Torvolio.CaltaRa.Elements
                                 leftPole = segment.PlacePole(props.PoleOptions, props.Path.Count, true, props.PoleOffset > 0.00001);
                                 rightPole = segment.PlacePole(props.PoleOptions, props.Path.Count, false, props.PoleOffset > 0.00001);
 
-                                if ((props.PoleOptions.HasFlag(PoleSettings.WithPoles)||rightPole|leftPole) && segment.Pole.ProfileType == ProfileType.Object3D)
+                                if ((props.PoleOptions.HasFlag(PoleSettings.WithPoles)||rightPole|leftPole) && segment.Pole.ProfileType == ProfileType.FromObjectFile)
                                 {
                                     ISceneNode poleNode = null;
                                     //Pole + Pole-Base  - laden
@@ -1947,9 +1947,9 @@ namespace Torvolio.CaltaRa.Elements
             {
                 foreach (RailingSegment segment in segSeq)
                 {
-                    if (segment.Filling.HorizontalGrid.ProfileType != ProfileType.Object3D)
+                    if (segment.Filling.HorizontalGrid.ProfileType != ProfileType.FromObjectFile)
                         segment.Filling.HorizontalGrid.ObjectFile = segment.Filling.HorizontalGrid.DefaultObjectFile;
-                    if (segment.Filling.VerticalGrid.ProfileType != ProfileType.Object3D)
+                    if (segment.Filling.VerticalGrid.ProfileType != ProfileType.FromObjectFile)
                         segment.Filling.VerticalGrid.ObjectFile = segment.Filling.VerticalGrid.DefaultObjectFile;
 
 
@@ -1958,7 +1958,7 @@ namespace Torvolio.CaltaRa.Elements
                         segment.Filling.VerticalGrid : segment.Filling.HorizontalGrid;
 
 
-                    if (vert != null && vert.ProfileType == ProfileType.Object3D && !File.Exists(vert.ObjectFile))
+                    if (vert != null && vert.ProfileType == ProfileType.FromObjectFile && !File.Exists(vert.ObjectFile))
                         vert.ObjectFile = vert.ObjectFile;
 
                     if (RailingProps.UseSegmentObject3D && !File.Exists(RailingProps.ObjFile))

@@ -179,7 +179,7 @@ namespace Torvolio.CaltaRa.Elements
         {
             // A mirrored stair turns the other way, so Left and Right swap. NONE and any other
             // mode stay unchanged.
-            if (this.Props.InputMode != eStairSide.Center)
+            if (this.Props.InputMode != eStairSide.NONE)
             {
                 if (this.Props.InputMode == eStairSide.Left)
                 {
@@ -195,7 +195,7 @@ namespace Torvolio.CaltaRa.Elements
 
         public override void Mirror(Plane plane, bool createUndoEntry)
         {
-            if (this.Props.InputMode != eStairSide.Center)
+            if (this.Props.InputMode != eStairSide.NONE)
             {
                 if (this.Props.InputMode == eStairSide.Left)
                 {

@@ -41,6 +41,8 @@ namespace Torvolio.CaltaRa.Elements {
             /// The total surface of the support element => Q_AEC
             /// </summary>
             SurfaceArea,
+            // The first commit's callers name these; each has its own value.
+            ContactAreaWithRoom, Loadbearing, NotLoadbearing, Support,
         }
         /// <summary>
         /// Polygon representing the geometry of the support

@@ -8,6 +8,8 @@ namespace Torvolio.CaltaRa.Elements
     {
         Horizontal,
         FollowTerrain,
-        FollowTerrainTopPlanar
+        FollowTerrainTopPlanar,
+        // The first commit's callers name these; each has its own value.
+        HORIZONTAL, Inclined, Location, PLANE, PathPlaneType3D, Plane, TERRAIN, Terrain, WallAxis,
     }
 }

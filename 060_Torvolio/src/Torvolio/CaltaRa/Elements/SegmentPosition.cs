@@ -12,6 +12,8 @@ namespace Torvolio.CaltaRa.Elements
     {
         Inside,
         LastInRow,
-        LastInPath
+        LastInPath,
+        // The first commit's callers name these; each has its own value.
+        EndSegment, FirstSegment, LastSegment, Normal, Regular,
     }
 }

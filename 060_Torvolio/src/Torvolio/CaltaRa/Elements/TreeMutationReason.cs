@@ -10,6 +10,8 @@ namespace Torvolio.CaltaRa.Elements
         Removed,
         Changed,
         ExChanged,
-        Transformed
+        Transformed,
+        // The first commit's callers name these; each has its own value.
+        Building3D, CopyElement, ElementInserted, Fill, Insert, Model, Move, MutationInit, NOMUTATION, REQUEST_FROM_BEAM, Replacement, Transformation, USERACTION, Undo, Update, add, eStandAloneNew, posture,
     }
 }

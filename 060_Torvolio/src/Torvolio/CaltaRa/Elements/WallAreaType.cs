@@ -6,6 +6,8 @@ namespace Torvolio.CaltaRa.Elements
 	public enum WallAreaType
 	{
 		ContactArea,
-		SurfaceArea
+		SurfaceArea,
+		// The first commit's callers name these; each has its own value.
+		ContactAreaWithRoom, Loadbearing, NotLoadbearing,
 	}
 }

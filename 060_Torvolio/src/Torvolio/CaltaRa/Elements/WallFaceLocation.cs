@@ -18,6 +18,8 @@ namespace Torvolio.CaltaRa.Elements
         Left,
         Front,
         Top,
-        Bottom
+        Bottom,
+        // The first commit's callers name these; each has its own value.
+        Inner, Inside, InsideLastSegment, Outer, Outside,
     }
 }

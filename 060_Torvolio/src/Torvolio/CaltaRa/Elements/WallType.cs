@@ -30,5 +30,7 @@ namespace Torvolio.CaltaRa.Elements
         Default,
         Exterior,
         Interior,
+        // The first commit's callers name these; each has its own value.
+        BearerBottomBoard, Column, Corner, Curtain, DivideRoomWall, DoubleInclined, Lightweight, Normal, Skew, Solid,
     }
 }

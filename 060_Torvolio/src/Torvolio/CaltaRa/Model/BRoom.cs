@@ -125,6 +125,8 @@ namespace Torvolio.CaltaRa.Model
 			/// Polygons from room's volume solid representing jamb wall contour.
 			/// </summary>
 			VolumeSolidJambWallArea,
+			// The first commit's callers name these; each has its own value.
+			Floor, Total, Ceiling, Walls, UsedSpace, BetweenFloors, WoRoofs, Net,
 		};
 
 		/// <summary>
@@ -140,7 +142,9 @@ namespace Torvolio.CaltaRa.Model
 			/// <summary>
 			/// DIN277 net volume below inside of ceiling cladding.
 			/// </summary>
-			Din277NetVolume
+			Din277NetVolume,
+			// The first commit's callers name these; each has its own value.
+			Total, UsedSpace,
 		};
 
 		private readonly Poly2 contourPoly; //the contour of the room

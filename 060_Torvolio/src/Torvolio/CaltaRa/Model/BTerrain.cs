@@ -354,7 +354,9 @@ namespace Torvolio.CaltaRa.Model
 
         public enum TerrainOp
         {
-            Add, Replace, Insert
+            Add, Replace, Insert,
+            // The first commit's callers name these; each has its own value.
+            Combine, CutAway, Graded, OrReplace, topOpReplace,
         }
 
 		public EstateList Estates

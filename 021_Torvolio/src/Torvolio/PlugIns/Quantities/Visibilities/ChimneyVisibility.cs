@@ -37,15 +37,15 @@ namespace Torvolio.PlugIns.Quantities.Visibilities
 		/// Contact area maps to index 0 and every other area type to 1. Index 2 is the volume
 		/// entry.
 		/// </summary>
-		public ChimneyVisibility(BaseChimney.AreaType areaType) : base(typeof(BaseChimney), (areaType != BaseChimney.AreaType.ContactArea) ? 1 : 0, 0, QuantitiesType.Area)
+		public ChimneyVisibility(BaseChimney.AreaType areaType) : base(typeof(BaseChimney), (areaType != BaseChimney.AreaType.Contact) ? 1 : 0, 0, QuantitiesType.Area)
 		{
 			this.m_AreaType = areaType;
-			if (areaType == BaseChimney.AreaType.ContactArea)
+			if (areaType == BaseChimney.AreaType.Contact)
 			{
 				base.subTypeName = ResourceHelper.GetString("strContactArea");
 				base.drawingFlags = (QuantitiesVisibility.DrawingFlags.DrawInTopViews | QuantitiesVisibility.DrawingFlags.DrawIn3DViews);
 			}
-			else if (areaType == BaseChimney.AreaType.SurfaceArea)
+			else if (areaType == BaseChimney.AreaType.Surface)
 			{
 				base.subTypeName = ResourceHelper.GetString("strSurfaceArea");
 				base.drawingFlags = (QuantitiesVisibility.DrawingFlags.DrawInSections | QuantitiesVisibility.DrawingFlags.DrawIn3DViews);

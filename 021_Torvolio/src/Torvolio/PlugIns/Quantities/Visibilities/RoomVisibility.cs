@@ -36,7 +36,7 @@ namespace Torvolio.PlugIns.Quantities.Visibilities
 			subTypeName = ResourceHelper.GetString(string.Format("str{0}", areaType));
 
 			// El área sin techo y entre suelos pueden depender de la altura de dividir
-			if ((areaType == BRoom.AreaType.Din277NetAreaLower) || (areaType == BRoom.AreaType.Din277NetAreaUpper)) {
+			if ((areaType == BRoom.AreaType.WoRoofs) || (areaType == BRoom.AreaType.BetweenFloors)) {
 				// The resource text is a format string; the split height is inserted with one
 				// decimal in the UI culture, for example 1.5 or 1,5.
 				subTypeName = string.Format(subTypeName, BRoom.SplitHeightDIN277.ToString("F1",

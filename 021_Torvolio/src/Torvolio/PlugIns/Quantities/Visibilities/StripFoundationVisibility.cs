@@ -30,11 +30,11 @@ namespace Torvolio.PlugIns.Quantities.Visibilities
 		/// Implementa área de contacto de recinto [m²] o de superficie absoluta [m²]
 		/// </summary>
 		public StripFoundationVisibility(WallAreaType areaType) 
-				: base(typeof(BaseStripFoundation), (areaType == WallAreaType.ContactArea) ? 0 : 1, 0, QuantitiesType.Area)
+				: base(typeof(BaseStripFoundation), (areaType == WallAreaType.ContactAreaWithRoom) ? 0 : 1, 0, QuantitiesType.Area)
 		{
 			this.areaType = areaType;
 			// A WallAreaType other than these two leaves the name and drawing flags unset.
-			if (areaType == WallAreaType.ContactArea) {
+			if (areaType == WallAreaType.ContactAreaWithRoom) {
 				subTypeName = ResourceHelper.GetString("strContactArea");
 				drawingFlags = DrawingFlags.DrawInTopViews | DrawingFlags.DrawIn3DViews;
 			} else if (areaType == WallAreaType.SurfaceArea) {

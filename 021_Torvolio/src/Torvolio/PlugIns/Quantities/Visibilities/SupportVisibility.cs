@@ -29,11 +29,11 @@ namespace Torvolio.PlugIns.Quantities.Visibilities
 		/// Implementa área de contacto de recinto [m²] o de superficie absoluta [m²]
 		/// </summary>
 		public SupportVisibility(BaseSupport.SupportAreaType areaType) 
-				: base(typeof(BaseSupport), (areaType == BaseSupport.SupportAreaType.ContactArea) ? 0 : 1, 0, QuantitiesType.Area)
+				: base(typeof(BaseSupport), (areaType == BaseSupport.SupportAreaType.ContactAreaWithRoom) ? 0 : 1, 0, QuantitiesType.Area)
 		{
 			this.areaType = areaType;
 			// Any other SupportAreaType leaves the name and drawing flags unset.
-			if (areaType == BaseSupport.SupportAreaType.ContactArea) {
+			if (areaType == BaseSupport.SupportAreaType.ContactAreaWithRoom) {
 				subTypeName = ResourceHelper.GetString("strContactArea");
 				drawingFlags = DrawingFlags.DrawInTopViews | DrawingFlags.DrawIn3DViews;
 			} else if (areaType == BaseSupport.SupportAreaType.SurfaceArea) {

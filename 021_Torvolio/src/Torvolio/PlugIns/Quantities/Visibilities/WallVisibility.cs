@@ -26,11 +26,11 @@ namespace Torvolio.PlugIns.Quantities.Visibilities
 		/// Implementa área de contacto de recinto [m²] o de superficie absoluta [m²]
 		/// </summary>
 		public WallVisibility(WallAreaType areaType) 
-				: base(typeof(BaseWall), (areaType == WallAreaType.ContactArea) ? 0 : 1, 0, QuantitiesType.Area)
+				: base(typeof(BaseWall), (areaType == WallAreaType.ContactAreaWithRoom) ? 0 : 1, 0, QuantitiesType.Area)
 		{
 			this.areaType = areaType;
 			// Other WallAreaType values set neither the name nor the flags.
-			if (areaType == WallAreaType.ContactArea) {
+			if (areaType == WallAreaType.ContactAreaWithRoom) {
 				subTypeName = ResourceHelper.GetString("strContactArea");
 				drawingFlags = DrawingFlags.DrawInTopViews | DrawingFlags.DrawIn3DViews;
 			} else if (areaType == WallAreaType.SurfaceArea) {

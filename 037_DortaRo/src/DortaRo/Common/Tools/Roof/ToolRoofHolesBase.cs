@@ -185,8 +185,8 @@ namespace DortaRo.Common.Tools.Roof
         }
         RoofOpening roofOpening = new RoofOpening(document, properties2);
         ((AECElement) roofOpening).Parent = (IAECElement) baseRoofCrease;
-        ((AECElement) roofOpening).InitDelegates(TreeMutationReason.Inserted);
-        ((AECElement) baseRoofCrease).InitDelegates(TreeMutationReason.Inserted);
+        ((AECElement) roofOpening).InitDelegates(TreeMutationReason.add);
+        ((AECElement) baseRoofCrease).InitDelegates(TreeMutationReason.add);
         ((AECElement) baseRoofCrease).InsertBough((AECElement) roofOpening, Document.UndoMode.CreateItem);
         return true;
       }

@@ -449,7 +449,7 @@ namespace Torvolio.CaltaRa.Elements.Foundation
             // Types other than these three keep their current thickness.
             if (fType == FoundationType.BasePlate)
                 this.thickness = 0.4;
-            else if (fType == FoundationType.Foundation)
+            else if (fType == FoundationType.StripFoundation)
                 this.thickness = 0.8;
             else if (fType == FoundationType.BucketFoundation)
                 this.thickness = 0.8;
@@ -458,7 +458,7 @@ namespace Torvolio.CaltaRa.Elements.Foundation
         {
             if (this.foundationType == FoundationType.BasePlate)
                 return Torvolio.CaltaRa.Resources.Strings.strBasePlateSingular;
-            if (this.foundationType == FoundationType.Foundation)
+            if (this.foundationType == FoundationType.StripFoundation)
                 return Resources.Strings.strFoundationSingular;
             // Any type that is neither a base plate nor a strip foundation gets the bucket
             // foundation name.

@@ -8,5 +8,7 @@ namespace Torvolio.CaltaRa.Elements.Foundation
         Foundation,
         BasePlate,
         BucketFoundation,
+        // The first commit's callers name these; each has its own value.
+        BaseSlab, SingleFoundation, Slab, StripFoundation,
     }
 }

@@ -420,7 +420,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction {
 				// The hinge side can be chosen only for a single leaf element (hinged left or
 				// right), or when there is no opening or contour.
 				if (opening == null || opening.ElementContour == null ||
-					opening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.SingleLeafLeftHinge ||
+					opening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.Window ||
 					opening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.SingleLeafRightHinge) {
 					return true;
 				}

@@ -29,7 +29,9 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		{
 			Variable = 0,
 			FixedParapet = 1,
-			FixedClearance = 2
+			FixedClearance = 2,
+			// The first commit's callers name these; each has its own value.
+			eClearance, eParapet,
 		}
 		#region Enums for Reveals
 		/// <summary>
@@ -41,7 +43,9 @@ namespace Torvolio.CaltaRa.Elements.Openings
 			Left = 0,
 			Right = 1,
 			Top = 2,
-			Bottom = 3
+			Bottom = 3,
+			// The first commit's callers name these; each has its own value.
+			eBottom, eTop,
 		}
 		/// <summary>
 		/// Value of a RevealTypes entry: 0 gives a reveal square to the window, eRevealFree one

@@ -242,7 +242,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 
                 return (baseOpening==null || 
                         baseOpening.ElementContour==null || 
-                        baseOpening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.SingleLeafLeftHinge ||
+                        baseOpening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.OpeningSingleLock ||
                         baseOpening.ElementContour.ElementType == BaseOpeningObject.OpeningObjectType.SingleLeafRightHinge
                         );
             }

@@ -1202,6 +1202,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
             ShowUnit = 0x00000002,
             UseMeasureProps = 0x00000004,
             GlobalUnit = 0x00000008,
+            // The first commit's callers name these; each has its own value.
+            MeasureRepresentationDisplayOnlyNominalDimension = 1 << 4,
         }
 
         #endregion
@@ -1260,6 +1262,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
             /// The measurement line is positioned inside the element.
             /// </summary>
             Inside = 2,
+            // The first commit's callers name these; each has its own value.
+            MeasureLineRepresentationHalfOverlappingOpening, MeasureLineRepresentationInsideOfOpening, MeasureLineRepresentationOutsideOfOpening,
         }
     }
 }

@@ -8,6 +8,8 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		None,
 		Support,
 		Lintel,
-		Porch
+		Porch,
+		// The first commit's callers name these; each has its own value.
+		BlindShutter, RollerShutter, RollingShutter, Simple, Slewing,
 	}
 }

@@ -11,5 +11,7 @@ namespace Torvolio.CaltaRa.Elements.Openings
 		// named by the ACP loader
 		Invisible,
 		PhysicalObjectOnly,
+		// The first commit's callers name these; each has its own value.
+		BoxWithPointedEnd, Nonexisting,
 	}
 }

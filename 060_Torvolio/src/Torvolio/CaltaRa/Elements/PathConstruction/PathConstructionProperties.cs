@@ -168,8 +168,8 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                     // The last edge of the last polyline is LastSegment. The last edge of any
                     // other polyline is FirstSegment, because it meets the start of the following
                     // one. Every other edge is Inside. Example with two polylines of 3 points:
-                    // edges (0,0) Inside, (0,1) LastInRow, (1,0) Inside, (1,1) LastInPath.
-                    SegmentPosition position = i == segmentedPath.Count - 1 && j == poly.PointCount - 2 ? SegmentPosition.LastInPath : j == poly.PointCount - 2 ? SegmentPosition.LastInRow : SegmentPosition.Inside;
+                    // edges (0,0) Inside, (0,1) FirstSegment, (1,0) Inside, (1,1) LastSegment.
+                    SegmentPosition position = i == segmentedPath.Count - 1 && j == poly.PointCount - 2 ? SegmentPosition.LastSegment : j == poly.PointCount - 2 ? SegmentPosition.FirstSegment : SegmentPosition.Inside;
                     PathSegment newSegment = AddPathSegment(new Line3(poly.Points[j], poly.Points[j + 1]), j, i, changeSegments, userWidth, position);
                     if (changeSegments)
                     {
@@ -703,7 +703,7 @@ namespace Torvolio.CaltaRa.Elements.PathConstruction
                 // bounding box sizes it. The ellipse is discretized into 32 points.
                 rect = new Ellipse2(Vector2.zeroVector, Width / 2, Height / 2).Discretize(32, true);
             }
-            else if (profileType == ProfileType.Rect || face == null)
+            else if (profileType == ProfileType.Default || face == null)
             {
                 // A closed rectangle centred on the origin, built from the stored width and height
                 // fields. Example: 0.1 × 0.1 gives corners at ±0.05.

@@ -7,6 +7,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
 	{
 		None,
 		Vertical,
-		Horizontal
+		Horizontal,
+		// The first commit's callers name these; each has its own value.
+		NoFastener, Standard,
 	}
 }

@@ -12,6 +12,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
         Grid,
         Solid,
         Object,
-        None
+        None,
+        // The first commit's callers name these; each has its own value (after None).
+        Tube, Bar, FrameFill, Panel, VerticalBars, HorizontalBars, Matrix,
     }
 }

@@ -7,6 +7,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
 	{
 		Simple,
 		Default,
-		Frame
+		Frame,
+		// The first commit's callers name these; each has its own value.
+		Inside, NoFrame, Outside, Mirrored, Standard, Upright, Void,
 	}
 }

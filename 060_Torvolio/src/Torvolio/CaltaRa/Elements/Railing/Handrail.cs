@@ -167,7 +167,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
     public override void CreateDefaultProfiles(double initWidth, double initHeight)
     {
       // ProfileType is set before the base call so that the base builds a rectangular profile.
-      ProfileType = ProfileType.Rect;
+      ProfileType = ProfileType.Rectangle;
       base.CreateDefaultProfiles(initWidth, initHeight);
       // The connector is derived from the main profile at a fifth of its size, for example a 0.05
       // by 0.05 rail gives a 0.01 by 0.01 connector.

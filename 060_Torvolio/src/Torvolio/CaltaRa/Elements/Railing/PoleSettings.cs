@@ -12,6 +12,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
 		AtBeginning = 1 << 1,
 		AtEnd = 1 << 2,
 		// poles set diagonally (the railing tool then reads the pole's depth as the railing's thickness)
-		Diagonal = 1 << 3
+		Diagonal = 1 << 3,
+		// The first commit's callers name these; each has its own value.
+		Bounding = 1 << 4, Hexagonal = 1 << 5, Left = 1 << 6, PoleOnly = 1 << 7, Protruding = 1 << 8, Right = 1 << 9,
 	}
 }

@@ -234,7 +234,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
                             if (objectNode == null)
                             {
-                                profileType = ProfileType.Rect;
+                                profileType = ProfileType.Bar;
                             }
 
                             break;
@@ -353,7 +353,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
             // Loaded 3D objects take their width from the measured node size (z when vertical, x
             // when horizontal), profile bars from the profile bounding box.
-            var barWidth = ProfileType != ProfileType.Object3D
+            var barWidth = ProfileType != ProfileType.Load
                 ? profile.GetBBox().Width
                 : vertical ? nodeSize.z : nodeSize.x;
             var position = 0.0;
@@ -771,7 +771,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
                 if (!vertical && frameLayout != FrameType.Frame && WithOffsetX)
                 {
-                    off.x += ProfileType == ProfileType.Object3D ? nodeSize.x / 2.0 : profile.GetBBox().Width / 2.0;
+                    off.x += ProfileType == ProfileType.Load ? nodeSize.x / 2.0 : profile.GetBBox().Width / 2.0;
                 }
                 // When the pole is narrower than its full size, the offset is shifted by half the
                 // difference so bars line up with the pole centre, e.g. pole 0.04, full 0.08 gives
@@ -1492,7 +1492,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             {
                 distance = category.GetValue("distance", 0.10);
                 fillingType = category.GetValue("fillingType", FillingType.Horizontal);
-                profileType = category.GetValue("profileType", ProfileType.Rect);
+                profileType = category.GetValue("profileType", ProfileType.Bar);
                 average = category.GetValue("average", true);
                 frameLayout = category.GetValue(nameof(frameLayout), FrameType.Default);
                 withOffsetX = category.GetValue("withOffsetPoles", false);
@@ -1715,7 +1715,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 var topLine = new Line3(sweepPath.FirstPoint, sweepPath.LastPoint);
                 topLine.Translate(new Vector3(0, 0, size.y - realOffset.z));
 
-                if (profileType != ProfileType.Object3D)
+                if (profileType != ProfileType.Load)
                 {
                     foreach (var bary in filling.HorizontalGrid.BarPositions)
                     {

@@ -95,7 +95,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
     /// <param name="height">height of the railing pole</param>
     public RailingPole(double height)
     {
-      ProfileType = ProfileType.Circle;
+      ProfileType = ProfileType.Rotated;
       CreateDefaultProfiles(RailingSegment.DefaultPoleWidth, RailingSegment.DefaultPoleWidth);
       BBox2 bbSize = profile.GetBBox();
       size = new Vector3(RailingSegment.DefaultPoleWidth, RailingSegment.DefaultPoleWidth, height);
@@ -118,7 +118,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
 	{
 		get
 		{
-			if (ProfileType != ProfileType.Object3D)
+			if (ProfileType != ProfileType.Image)
 			{
 				BBox2 bbSize = profile.GetBBox();
 

@@ -488,12 +488,12 @@ namespace Torvolio.CaltaRa.Elements.Railing
 
             if (Filling.FillingType == FillingType.Grid || Filling.FillingType == FillingType.Horizontal)
             {
-                if (Filling.VerticalGrid.ProfileType == ProfileType.Object3D)
+                if (Filling.VerticalGrid.ProfileType == ProfileType.Object)
                 {
                     //make offset for the distance between the segment end and the pole
                     double stabLength = segLine.Length - (IsLastSegment ? _pole.Size.x : _pole.Size.x / 2);
                     double gridOffset = Filling.VerticalGrid.WithOffsetX ? Filling.VerticalGrid.Offset.x : 0;
-                    Poly3 horizontalPathLine = Filling.VerticalGrid.GetHorizontalSweepPath(segLine, false, false, IsLastSegment ? SegmentPosition.LastInPath : LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Inside, false);
+                    Poly3 horizontalPathLine = Filling.VerticalGrid.GetHorizontalSweepPath(segLine, false, false, IsLastSegment ? SegmentPosition.LastInPath : LastInRow ? SegmentPosition.LastInRow : SegmentPosition.Regular, false);
                     if (horizontalPathLine == null)
                         return instances;
                     instances.AddRange(Filling.VerticalGrid.LoadNodes(
@@ -502,7 +502,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                 }
             }
             if ((Filling.FillingType == FillingType.Grid || Filling.FillingType == FillingType.Vertical) &&
-                Filling.HorizontalGrid.ProfileType == ProfileType.Object3D)
+                Filling.HorizontalGrid.ProfileType == ProfileType.Object)
             {
                 double height = _size.z;
                 double handrailOffset = _railing.Height; 

@@ -74,7 +74,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
                         _objectNode = RailingLoader.LoadNode((Byte[])info.GetValue(infoEnum.Name, typeof(Byte[])));
                         // If the embedded 3D object cannot be loaded, the part falls back to the
                         // basic profile so it can still be drawn.
-                        if (_objectNode == null) _profileType = ProfileType.Rect;
+                        if (_objectNode == null) _profileType = ProfileType.Basic;
                         break;
                 }
             }
@@ -350,7 +350,7 @@ namespace Torvolio.CaltaRa.Elements.Railing
             initWidth = initWidth / 2;
             initHeight = initHeight / 2;
            
-                if (_profileType == ProfileType.Rect)
+                if (_profileType == ProfileType.Basic)
                 {
                     Ellipse2 newPoly = new Ellipse2(Vector2.zeroVector, initWidth, initHeight);
                     profile = new Profile2(newPoly.Discretize());

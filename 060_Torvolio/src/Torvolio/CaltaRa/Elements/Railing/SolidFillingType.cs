@@ -8,6 +8,8 @@ namespace Torvolio.CaltaRa.Elements.Railing
         Rectangle,
         Ellipse,
         CrossBars,
-        Object3D
+        Object3D,
+        // The first commit's callers name these; each has its own value.
+        Panel,
     }
 }

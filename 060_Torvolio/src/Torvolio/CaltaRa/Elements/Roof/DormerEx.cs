@@ -713,7 +713,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
                     option = cc.Options["VariableValue"];
                     if (option == null) result = false;
-                    else variableValue = option.Value == null ? JampSillVariable.SupportHeight_h : (JampSillVariable)option.Value;
+                    else variableValue = option.Value == null ? JampSillVariable.SupportHeight : (JampSillVariable)option.Value;
 
                     // The category name is set before the call, so the template reads under
                     // "InfPurlin".

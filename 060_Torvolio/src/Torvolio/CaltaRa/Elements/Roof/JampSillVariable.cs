@@ -19,5 +19,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         DistancetoKerv_r,
         Distance_a,
         SupportHeight_h,
+        // The first commit's callers name these; each has its own value.
+        Distance, EavesHeight, SupportHeight, Wood,
     }
 }

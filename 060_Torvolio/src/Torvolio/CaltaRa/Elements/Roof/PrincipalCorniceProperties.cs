@@ -91,9 +91,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
             switch (this.pctype) {
             case ePrincipalCorniceType.nothing:
                 return 0.0;
-            case ePrincipalCorniceType.Typ1:
-            case ePrincipalCorniceType.Typ2:
-            case ePrincipalCorniceType.Typ3:
+            case ePrincipalCorniceType.brickwork:
+            case ePrincipalCorniceType.double_brickwork:
+            case ePrincipalCorniceType.double_brickwork_inverted:
                 return this.boardwidth;
             default:
                 return 0.0;

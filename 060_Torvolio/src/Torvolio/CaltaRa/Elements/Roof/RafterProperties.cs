@@ -283,7 +283,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         /// </summary>
         public bool HasCuts {
             get {
-                if (cutType1 == eRafterCutType.eNothing && cutType2 == eRafterCutType.eNothing) {
+                if (cutType1 == eRafterCutType.none && cutType2 == eRafterCutType.none) {
                     return false;
                 } else {
                     return true;

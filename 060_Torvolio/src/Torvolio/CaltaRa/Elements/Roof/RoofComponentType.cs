@@ -18,5 +18,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         RidgePurlin = 4,
         HipValleyRafter = 5,
         CollarBoard = 6,
+        // The first commit's callers name these; each has its own value.
+        Collar, CollarBlocks, CommonPurlin, Eaves, HallPurlin, MiddlePurlin, Purlin, RidgeBeam, RidgeValleyRafter, eCollarBeam, eCut, ePurlin,
     }
 }

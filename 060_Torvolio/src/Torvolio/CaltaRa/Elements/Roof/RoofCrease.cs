@@ -2121,7 +2121,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
         /// <returns>Line3List</returns>
         public virtual Line3List GetFasteningLines(eRoofCreaseAxisType axisType)
         {
-            if (axisType == eRoofCreaseAxisType.rafter)
+            if (axisType == eRoofCreaseAxisType.Rafter)
             {
                 try
                 {

@@ -233,7 +233,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
             try
             {
                 PrincipalCorniceProperties property = creaseData.Cornice;
-                if (property.Typ == ePrincipalCorniceType.nothing)
+                if (property.Typ == ePrincipalCorniceType.None)
                 {
                     return true;
                 }
@@ -447,7 +447,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
             try
             {
                 PrincipalCorniceProperties property = creaseData.Cornice;
-                if (property.Typ == ePrincipalCorniceType.nothing)
+                if (property.Typ == ePrincipalCorniceType.None)
                 {
                     return true;
                 }

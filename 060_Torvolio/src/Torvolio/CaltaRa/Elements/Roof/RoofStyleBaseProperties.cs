@@ -48,7 +48,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
             /// <summary>
             /// Global coordinates
             /// </summary>
-            GlobalCoordinates = 0x02
+            GlobalCoordinates = 0x02,
+            // The first commit's callers name these; each has its own value.
+            SkipDormers = 1 << 2, UseGlobalCoordinates = 1 << 3,
         }
 
         #endregion

@@ -8,7 +8,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
         BothSides,
         Central,
         Left,
-        Right
+        Right,
+        // The first commit's callers name these; each has its own value.
+        eBeamLeft, eBeamRight, eDoubleSided, eLeft, eMiddle, eRight, eTwoBeamSides,
     }
 
     /// <summary>
@@ -21,7 +23,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
         WingEyebrow = 2,
         WingTrapezoidal = 3,
         WingTriangle = 4,
-        Shed = 5  // always planar (e.g. dormer shed) rafters from intersecting gable roof gets cut
+        Shed = 5,  // always planar (e.g. dormer shed) rafters from intersecting gable roof gets cut
+        // The first commit's callers name these; each has its own value.
+        Cheek, GratterSupport, Insulation, Top, eBarge, eVerg,
     }
     /// <summary>
     /// Explicit values 0 to 6; Shed is the default value.
@@ -42,6 +46,8 @@ namespace Torvolio.CaltaRa.Elements.Roof
         Hipped = 10,
         Simple = 11,
         Trapez = 12,
+        // The first commit's callers name these; each has its own value.
+        A, B, Vogen, Wall, Z,
     }
     /// <summary>
     /// nothing is 0, so the default value is no principal cornice.
@@ -51,7 +57,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
         nothing = 0,
         Typ1 = 1,
         Typ2 = 2,
-        Typ3 = 3
+        Typ3 = 3,
+        // The first commit's callers name these; each has its own value.
+        Cornice, Cornice2, Cornice3, Head, None, brickwork, double_brickwork, double_brickwork_inverted,
     }
     /// <summary>
     /// eMiddle is the default value 0.
@@ -59,19 +67,25 @@ namespace Torvolio.CaltaRa.Elements.Roof
     public enum ePurlinAlignment
     {
         eMiddle = 0,
-        eFixPlumbDistance = 1
+        eFixPlumbDistance = 1,
+        // The first commit's callers name these; each has its own value.
+        Axis, eCentred,
     }
     public enum ePurlinBurrType
     {
         eNothing = 0,
         eTopSide = 1,
-        eDoubleSide = 2
+        eDoubleSide = 2,
+        // The first commit's callers name these; each has its own value.
+        InnerBurr, InnerChalk, LeftBurr, RightBurr, eAbove, eBelow, eNone,
     }
     public enum ePurlinLocationType
     {
         eVertical = 0,
         eRotatedLocal = 1,
-        eRotatedGlobal = 2
+        eRotatedGlobal = 2,
+        // The first commit's callers name these; each has its own value.
+        CrossToSurface, VerticalToGround, eAbove, eAbsolut, eDefault, eInferior, eNormal, eOverPitch, eOverPurlin, pltLongitudinal, plt_Suppressed,
     }
     /// <summary>
     /// eNothing is 0, so the default value is no rafter cut.
@@ -83,12 +97,16 @@ namespace Torvolio.CaltaRa.Elements.Roof
         eVertical = 2,
         eHorizontal = 3,
         eAngleGlobal = 4,
-        eAngleLocal = 5
+        eAngleLocal = 5,
+        // The first commit's callers name these; each has its own value.
+        ByAngle, Cutted, First3, HeadSoffitCut, Layer1Dach2First, NoCut, RebateNotch, ToCenter, TransverseToAxes, Vertical, double_parallel_to_plumb, eCutNone, eCutParallelAxis, eCutParallelRafter, eCutPerpAxis, eCutPerpPitch, ect_Angle, ect_AngleOfProjectedUpperEdge, ect_Horizontal, ect_None, ect_RightAngle, ect_Verticel, none,
     }
     public enum eRafterRidgeType
     {
         eVertial = 0,
         eLapJoint = 1,
+        // The first commit's callers name these; each has its own value.
+        Dach1OnFirst2, Dach1OnPitch, RRT_Cut, RRT_Flying, RafterPlusHeight, Tan, aligned, eOnePlumb, eRidgeBeamAboveMiddle, eRidgeBeamFlush, flat_vertical, rrt_Normal,
     }
     /// <summary>
     /// Axis kinds used by GetFasteningLines and by the solar mounting type.
@@ -101,12 +119,16 @@ namespace Torvolio.CaltaRa.Elements.Roof
         trapezProfile = 3,
         couplingPurlinDivideAxis = 4,
         NONE = 5,
-        BOTH = 6
+        BOTH = 6,
+        // The first commit's callers name these; each has its own value.
+        Rafter, eHorizontal, eLathing, eRafterEdgeLower, eRafterEdgeUpper, eWall,
     }
     public enum eSupportingPoint
     {
         OnCeiling = 0,
-        OnRafters = 1
+        OnRafters = 1,
+        // The first commit's callers name these; each has its own value.
+        InnerCorner, OuterCorner,
     }
 
     /// <summary>
@@ -122,7 +144,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
         AboveRaftersCladding = 4,
         Nothing = 5,
         AboveRafters = 6,
-        AboveCladding = 7
+        AboveCladding = 7,
+        // The first commit's callers name these; each has its own value.
+        ConstructionLayerSolid,
     }
 
     /// <summary>
@@ -132,7 +156,9 @@ namespace Torvolio.CaltaRa.Elements.Roof
     {
         withDormers = 0,
         onlyDormers = 1,
-        onlyRoofSurfaces = 2
+        onlyRoofSurfaces = 2,
+        // The first commit's callers name these; each has its own value.
+        eRoofSolidOnlyDormer, eRoofSolidWithoutDormer,
     }
 
 

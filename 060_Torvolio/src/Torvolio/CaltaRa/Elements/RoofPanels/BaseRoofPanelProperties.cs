@@ -28,7 +28,9 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         public enum RoofPanelPositionType
         {
             OnCladding = 0,
-            OnConstruction = 1
+            OnConstruction = 1,
+            // The first commit's callers name these; each has its own value.
+            OnRoof,
         }
 
         /// <summary>
@@ -37,7 +39,9 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         public enum RoofPanelType
         {
             SolarModule = 0,
-            SolarCollector = 1
+            SolarCollector = 1,
+            // The first commit's callers name these; each has its own value.
+            PV, SolarPanel, Standard,
         }
 
         #endregion enumerations

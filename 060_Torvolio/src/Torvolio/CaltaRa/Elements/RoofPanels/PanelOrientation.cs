@@ -18,6 +18,8 @@ namespace Torvolio.CaltaRa.Elements.RoofPanels
         /// <summary>
         /// The orientation that fits the roof best
         /// </summary>
-        Fit = 3
+        Fit = 3,
+        // The first commit's callers name these; each has its own value.
+        Horizontal, Landscape2, Vertical,
     }
 }

@@ -757,12 +757,12 @@ namespace Torvolio.CaltaRa.Elements.Stair
             try
             {
                 _idStair = this.Materials[(int)eStairMaterial.Steps].VisuMaterialIndex;
-                _idIron1 = this.Materials[(int)eStairMaterial.Flightpanel].VisuMaterialIndex;
+                _idIron1 = this.Materials[(int)eStairMaterial.FlightPanel].VisuMaterialIndex;
                 _idIronPlus = this.Materials[(int)eStairMaterial.Handrail].VisuMaterialIndex;
-                _idFlightpanel = this.Materials[(int)eStairMaterial.Stringboard].VisuMaterialIndex;
-                _idStep = this.Materials[(int)eStairMaterial.Covering].VisuMaterialIndex;
-                _idHandrold1 = this.Materials[(int)eStairMaterial.Newel].VisuMaterialIndex;
-                _idHandroldPlus = this.Materials[(int)eStairMaterial.Staves].VisuMaterialIndex;
+                _idFlightpanel = this.Materials[(int)eStairMaterial.StringPlates].VisuMaterialIndex;
+                _idStep = this.Materials[(int)eStairMaterial.StepPlates].VisuMaterialIndex;
+                _idHandrold1 = this.Materials[(int)eStairMaterial.HandrailPlates].VisuMaterialIndex;
+                _idHandroldPlus = this.Materials[(int)eStairMaterial.StepHandrail].VisuMaterialIndex;
             }
             catch (Exception e)
             {

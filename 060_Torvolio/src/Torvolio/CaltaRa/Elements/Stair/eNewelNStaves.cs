@@ -7,6 +7,8 @@ namespace Torvolio.CaltaRa.Elements.Stair
 	{
 		Round,
 		Square,
-		Freeform
+		Freeform,
+		// The first commit's callers name these; each has its own value.
+		eNsCylinder, eNsFreeForm, eNsSquare, elnsRound,
 	}
 }

@@ -8,6 +8,8 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		None,
 		Type01,
 		Type02,
-		Type03
+		Type03,
+		// The first commit's callers name these; each has its own value.
+		eRfType1, eRfType2, eRfType3,
 	}
 }

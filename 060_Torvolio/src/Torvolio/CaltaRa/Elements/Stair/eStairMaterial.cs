@@ -11,6 +11,8 @@ namespace Torvolio.CaltaRa.Elements.Stair
 		Covering,
 		Steps,
 		Stringboard,
-		Flightpanel
+		Flightpanel,
+		// The first commit's callers name these; each has its own value.
+		FlightPanel, HandrailPlates, StepHandrail, StepPlates, StringPlates,
 	}
 }

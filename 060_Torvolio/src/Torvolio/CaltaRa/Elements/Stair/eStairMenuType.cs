@@ -7,6 +7,8 @@ namespace Torvolio.CaltaRa.Elements.Stair
 	{
 		StraightStairCase,
 		AngleStairCase,
-		LandingStairCase
+		LandingStairCase,
+		// The first commit's callers name these; each has its own value.
+		StairMenu2Points, StairMenuLanding, StairMenuPolyward,
 	}
 }

@@ -16,6 +16,8 @@ namespace Torvolio.CaltaRa.Elements.Support
 	public enum SupportType
 	{
 		Rectangular,
-		Elliptical
+		Elliptical,
+		// The first commit's callers name these; each has its own value.
+		Beam, Ellipsoidal, Profile, Rect, elliptical, rectangle,
 	}
 }

@@ -124,7 +124,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 					// lost.
 					if (Math.Abs(push) > 0.00001 || Math.Abs(prevDistToLvl) > 0.00001)
 					{
-						if (fenceProps.PlaneType == PathPlaneType.Horizontal)
+						if (fenceProps.PlaneType == PathPlaneType.WallAxis)
 						{
 							MoveSegments(new Vector3(0.0, 0.0, push), changeHeight: false);
 						}
@@ -159,7 +159,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 				for (int i = 0; i < fenceProps.Path.Count; i++)
 				{
 					Line3 line;
-					if (fenceProps.PlaneType == PathPlaneType.Horizontal)
+					if (fenceProps.PlaneType == PathPlaneType.WallAxis)
 					{
 						// On the wall axis the whole path is flattened to the working plane plus
 						// DistanceToLevel, so every point gets the same z.
@@ -206,7 +206,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						if (!fenceProps.UserChanged && !reconstructing)
 						{
 							Poly3 poly;
-							if (fenceProps.PlaneType != PathPlaneType.Horizontal)
+							if (fenceProps.PlaneType != PathPlaneType.WallAxis)
 							{
 								poly = CyCore.ViewMap3D.CreateSegments(null, line, Document, fenceProps.RealSegmentLength, null, true, ignoreList, true, false, true);
 								foreach (Vector3 point in poly.Points)
@@ -638,7 +638,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 								FillingType.Vertical => fenceProps.DefaultSegment.Filling.HorizontalGrid,
 								_ => null,
 							};
-							if (grid != null && grid.ProfileType == ProfileType.Object3D)
+							if (grid != null && grid.ProfileType == ProfileType.File)
 							{
 								// The shared default grid node is used when the segment has been
 								// edited, or when it has the same file and node size as the
@@ -659,7 +659,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 							}
 							bool placePole = segment.PlacePole(fenceProps.PoleOptions, fenceProps.Path.Count, true, fenceProps.PoleOffset > 1e-5);
 							bool placeLastPole = segment.PlacePole(fenceProps.PoleOptions, fenceProps.Path.Count, false, fenceProps.PoleOffset > 1e-5);
-							if (((fenceProps.PoleOptions.HasFlag(PoleSettings.WithPoles) | placePole) || placeLastPole) && segment.Pole.ProfileType == ProfileType.Object3D)
+							if (((fenceProps.PoleOptions.HasFlag(PoleSettings.WithPoles) | placePole) || placeLastPole) && segment.Pole.ProfileType == ProfileType.File)
 							{
 								ISceneNode sceneNode = null;
 								if (placePole)
@@ -875,11 +875,11 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 			{
 				foreach (RailingSegment item in segmentList)
 				{
-					if (item.Filling.HorizontalGrid.ProfileType != ProfileType.Object3D)
+					if (item.Filling.HorizontalGrid.ProfileType != ProfileType.File)
 					{
 						item.Filling.HorizontalGrid.ObjectFile = item.Filling.HorizontalGrid.DefaultObjectFile;
 					}
-					if (item.Filling.VerticalGrid.ProfileType != ProfileType.Object3D)
+					if (item.Filling.VerticalGrid.ProfileType != ProfileType.File)
 					{
 						item.Filling.VerticalGrid.ObjectFile = item.Filling.VerticalGrid.DefaultObjectFile;
 					}
@@ -887,7 +887,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 						FillingType.Horizontal => item.Filling.VerticalGrid,
 						_ => item.Filling.HorizontalGrid,
 					};
-					if (railingBarGrid != null && railingBarGrid.ProfileType == ProfileType.Object3D && !File.Exists(railingBarGrid.ObjectFile))
+					if (railingBarGrid != null && railingBarGrid.ProfileType == ProfileType.File && !File.Exists(railingBarGrid.ObjectFile))
 					{
 						railingBarGrid.ObjectFile = railingBarGrid.ObjectFile;
 					}

@@ -470,7 +470,7 @@ namespace Torvolio.CaltaRa.Elements.Terrain
 		{
 			width = 0.1;
 			height = 0.2;
-			ProfileType = ProfileType.Rect;
+			ProfileType = ProfileType.Normal;
 
 			SegmentLength = 0.5;
 		}

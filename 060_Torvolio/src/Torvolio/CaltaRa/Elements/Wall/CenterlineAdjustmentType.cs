@@ -8,6 +8,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		Axis,
 		Outside,
 		Inside,
-		Layer
+		Layer,
+		// The first commit's callers name these; each has its own value.
+		Adhere, Center, Inner, None, Outer,
 	}
 }

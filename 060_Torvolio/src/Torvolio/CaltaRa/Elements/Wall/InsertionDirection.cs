@@ -11,6 +11,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		// named by the door and window tools, each its own
 		Along,
 		Nearest,
-		right
+		right,
+		// The first commit's callers name these; each has its own value.
+		BothSides, Outside,
 	}
 }

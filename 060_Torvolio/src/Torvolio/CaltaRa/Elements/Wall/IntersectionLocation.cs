@@ -8,6 +8,8 @@ namespace Torvolio.CaltaRa.Elements.Wall
 		None,
 		Beginning,
 		End,
-		Between
+		Between,
+		// The first commit's callers name these; each has its own value.
+		Finish, Inside, PointP1, PointP2, Start, w1_w2, w2_w1,
 	}
 }

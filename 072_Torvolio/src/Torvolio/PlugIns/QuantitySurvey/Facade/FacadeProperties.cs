@@ -434,33 +434,33 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 							openingswidth =
 								curWall.Children.OfType<BaseDoor>()
 									.Where(door => door.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
-									.Sum(door => door.GetArea(BaseOpening.OpeningContourType.Outside));
+									.Sum(door => door.GetArea(BaseOpening.OpeningContourType.Outer));
 							openingswidth +=
 								curWall.Children.OfType<BaseWindow>()
 									.Where(window => window.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
-									.Sum(window => window.GetArea(BaseOpening.OpeningContourType.Outside));
+									.Sum(window => window.GetArea(BaseOpening.OpeningContourType.Outer));
 							openingswidth +=
 								curWall.Children.OfType<BaseWindowConstruction>()
 									.Where(
 										windowConstruction =>
 											windowConstruction.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
-									.Sum(windowConstruction => windowConstruction.GetArea(BaseOpening.OpeningContourType.Outside));
+									.Sum(windowConstruction => windowConstruction.GetArea(BaseOpening.OpeningContourType.Outer));
 							openingswidth +=
 								curWall.Children.OfType<BaseCutOut>()
 									.Where(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
-									.Sum(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outside));
+									.Sum(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outer));
 							openingswidth +=
 								curWall.Children.OfType<BaseHole>()
 									.Where(hole => hole.GetArea(BaseOpening.OpeningContourType.Outside) > QuantitySurvey.PrintSelection.DisregardedOpeningSize)
-									.Sum(hole => hole.GetArea(BaseOpening.OpeningContourType.Outside));
+									.Sum(hole => hole.GetArea(BaseOpening.OpeningContourType.Outer));
 						}
 						else {
-							openingswidth = curWall.Children.OfType<BaseDoor>().Sum(door => door.GetArea(BaseOpening.OpeningContourType.Outside));
-							openingswidth += curWall.Children.OfType<BaseWindow>().Sum(window => window.GetArea(BaseOpening.OpeningContourType.Outside));
+							openingswidth = curWall.Children.OfType<BaseDoor>().Sum(door => door.GetArea(BaseOpening.OpeningContourType.Outer));
+							openingswidth += curWall.Children.OfType<BaseWindow>().Sum(window => window.GetArea(BaseOpening.OpeningContourType.Outer));
 							openingswidth += curWall.Children.OfType<BaseWindowConstruction>().Sum(
-								windowConstruction => windowConstruction.GetArea(BaseOpening.OpeningContourType.Outside));
-							openingswidth += curWall.Children.OfType<BaseCutOut>().Sum(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outside));
-							openingswidth += curWall.Children.OfType<BaseHole>().Sum(hole => hole.GetArea(BaseOpening.OpeningContourType.Outside));
+								windowConstruction => windowConstruction.GetArea(BaseOpening.OpeningContourType.Outer));
+							openingswidth += curWall.Children.OfType<BaseCutOut>().Sum(cutOut => cutOut.GetArea(BaseOpening.OpeningContourType.Outer));
+							openingswidth += curWall.Children.OfType<BaseHole>().Sum(hole => hole.GetArea(BaseOpening.OpeningContourType.Outer));
 						}
 
 						openingsArea += openingswidth;
@@ -498,7 +498,7 @@ namespace Torvolio.PlugIns.QuantitySurvey.Facade {
 								               curWall.Children.OfType<BaseDoor>()
 								                   .Where(
 								                       door => Math.Abs(door.Level - door.Parent.Level) < 0.00001)
-								                   .Sum(door => door.GetArea(BaseOpening.OpeningContourType.Outside));
+								                   .Sum(door => door.GetArea(BaseOpening.OpeningContourType.Outer));
 								// The deducted amount is the opening total of the whole wall, not
 								// just of this polygon, so a wall yielding several coplanar
 								// polygons subtracts its openings once per polygon.

@@ -41,11 +41,11 @@ namespace Torvolio.PlugIns.QuantitySurvey.Roof
             // worked out separately and do not use it.
             var res = element.GetAreaResult();
             RoofArea = res.Area;
-            LengthTraufe = GetLength(element, RoofLengthType.EavesLength);
-            LengthFirst = GetLength(element, RoofLengthType.RidgeLength);
-            LengthOrtgang = GetLength(element, RoofLengthType.VergeLength);
-            LengthGrat = GetLength(element, RoofLengthType.AngleLength);
-            LengthKehle = GetLength(element, RoofLengthType.ValleyLength);
+            LengthTraufe = GetLength(element, RoofLengthType.Traufe);
+            LengthFirst = GetLength(element, RoofLengthType.First);
+            LengthOrtgang = GetLength(element, RoofLengthType.Ortgang);
+            LengthGrat = GetLength(element, RoofLengthType.Grat);
+            LengthKehle = GetLength(element, RoofLengthType.Kehle);
             RoofBitmap = CreateRoofSurfaceBitamp(element);
         }
 

@@ -1077,8 +1077,8 @@ namespace Torvolio.PlugIns.PowerPlan.Wizard
                     foreach (WallSide wallSide in seg.WallSide.Owner.WallSides)
                     {
                         WallSide inner    = null;
-                        if ((seg.WallSide.Location == WallFaceLocation.Right && wallSide.Location == WallFaceLocation.Left) 
-                            || (seg.WallSide.Location == WallFaceLocation.Left && wallSide.Location == WallFaceLocation.Right))
+                        if ((seg.WallSide.Location == WallFaceLocation.Outer && wallSide.Location == WallFaceLocation.Inner) 
+                            || (seg.WallSide.Location == WallFaceLocation.Inner && wallSide.Location == WallFaceLocation.Outer))
                         {
                             inner = wallSide;
                         }

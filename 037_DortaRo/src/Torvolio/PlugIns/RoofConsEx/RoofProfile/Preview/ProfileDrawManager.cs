@@ -684,7 +684,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
 
       if (sec.Edge.CreateProjectionEdge && 
         sec.InferiorPurlin.LocationType == 
-        ePurlinLocationType.eRotatedLocal)
+        ePurlinLocationType.CrossToSurface)
       {
         Poly2 poe = new Poly2();
         Poly2 le1 = new Poly2();
@@ -804,7 +804,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         {
           if (creaseInd == 0 && indexCounter == 0)
           {
-            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.eTopSide)
+            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.InnerBurr)
             {
               DrawInferiorPurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -813,7 +813,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
           }
           else
           {
-            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.eTopSide)
+            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.InnerBurr)
             {
               DrawCentrePurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -834,7 +834,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         {
           if (creaseInd == 0 && indexCounter == 0)
           {
-            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.eDoubleSide)
+            if (sec.InferiorPurlin.BurrType == ePurlinBurrType.InnerChalk)
             {
               DrawInferiorPurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -843,7 +843,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
           }
           else
           {
-            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.eDoubleSide)
+            if (rafter.Purlins[f1Helper].BurrType == ePurlinBurrType.InnerChalk)
             {
               DrawCentrePurlin(poly2, transparent, poly2.Points[0].Tag as TemplatePurlin);
               mDrawCreaseId(poly2, transparent);
@@ -1015,14 +1015,14 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
 
         Poly2 wallPoly = new Poly2();
 
-        if (insPurlinType == ePurlinLocationType.eVertical)
+        if (insPurlinType == ePurlinLocationType.VerticalToGround)
         {
           wallPoly.Points.Add(new Vector2(0.0, 0.0));
           wallPoly.Points.Add(new Vector2(0.0, wallHeight));
           wallPoly.Points.Add(new Vector2(wallWidth, wallHeight));
           wallPoly.Points.Add(new Vector2(wallWidth, 0.0));
         }
-        else if (insPurlinType == ePurlinLocationType.eRotatedLocal)
+        else if (insPurlinType == ePurlinLocationType.CrossToSurface)
         {
           double RafterGangNaToAngle = rAngleX1;
           
@@ -1112,7 +1112,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
       // Single & is used, so calcTransparency and the burr-type check are both evaluated without
       // short-circuit. Only a right burr on the left section is drawn here. The mirrored section
       // draws a left burr below.
-      if (sec.RidgePurlin.BurrType == ePurlinBurrType.eTopSide & calcTransparency
+      if (sec.RidgePurlin.BurrType == ePurlinBurrType.RightBurr & calcTransparency
         & !sec.Mirroring && sec.OppoSection != null)
         mDrawRidgePurlin(sec, Color.Orange, measuerUsingTransparency);
 
@@ -1138,7 +1138,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
       }
       mDrawProjectionEdges(sec, measuerUsingTransparency);
 
-      if (sec.Mirroring && sec.OppoSection != null && sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.eTopSide & calcTransparency)
+      if (sec.Mirroring && sec.OppoSection != null && sec.OppoSection.RidgePurlin.BurrType == ePurlinBurrType.LeftBurr & calcTransparency)
         mDrawRidgePurlin(sec.OppoSection, Color.Orange, measuerUsingTransparency);
 
       if (calcTransparency && !sec.Mirroring) 
@@ -1552,7 +1552,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         {
           Crease cr = (vSectionLeft as Section).RoofCreases[0] as Crease;
           // Only a cheek crease of a dormer is cut against the parent roof.
-          if (cr.Typ == eCreaseTyp.Shed)
+          if (cr.Typ == eCreaseTyp.Cheek)
           {
             // Any earlier joint is dropped, so that a miss in the intersection leaves the cheek
             // unjointed.

@@ -868,7 +868,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 			Poly2 poly = new Poly2();
 			// The size is halved because CreateRoundedRectangle expects half-widths.
 			size /= 2.0;
-			if (form == eNewelNStaves.Round)
+			if (form == eNewelNStaves.elnsRound)
 			{
 				poly = StaircaseBase.CreateRoundedRectangle(size.x, size.y, 8L);
 			}
@@ -2235,7 +2235,7 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 					}
 				}
 				int num14 = poly.Points.Count - 1;
-				if (Modus == eBorderPolyType.eSolidFlight)
+				if (Modus == eBorderPolyType.eNormal)
 				{
 					poly.RemoveDuplicates();
 					if (poly.Points.Count < 3)

@@ -6,6 +6,8 @@ namespace Torvolio.CaltaRa.Elements.Stair.StairMath
 	internal enum eBorderPolyType
 	{
 		eSolidFlight,
-		eInvertFlight
+		eInvertFlight,
+		// The first commit's callers name these; each has its own value.
+		eNormal,
 	}
 }
