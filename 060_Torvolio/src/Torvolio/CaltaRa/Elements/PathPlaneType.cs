@@ -10,6 +10,9 @@ namespace Torvolio.CaltaRa.Elements
         FollowTerrain,
         FollowTerrainTopPlanar,
         // The first commit's callers name these; each has its own value.
-        HORIZONTAL, Inclined, Location, PLANE, PathPlaneType3D, Plane, TERRAIN, Terrain, WallAxis,
+        HORIZONTAL, Inclined, Location, PathPlaneType3D, Plane, TERRAIN, Terrain, WallAxis,
+        // 050 Terrain.cs registers the fence properties under PLANE and FenceToolPolygon.cs finds them with
+        // subtype 1.
+        PLANE = FollowTerrain,
     }
 }

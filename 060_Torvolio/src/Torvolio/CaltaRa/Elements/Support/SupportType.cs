@@ -18,6 +18,12 @@ namespace Torvolio.CaltaRa.Elements.Support
 		Rectangular,
 		Elliptical,
 		// The first commit's callers name these; each has its own value.
-		Beam, Ellipsoidal, Profile, Rect, elliptical, rectangle,
+		Beam, Profile, Rect, elliptical,
+		// 014 ConstructionalParts.2.cs registers the support properties under rectangle and SupportRectToolOnePoint.cs
+		// finds them with subtype 0.
+		rectangle = Rectangular,
+		// SupportEllipticalToolOnePoint.cs looks up under Ellipsoidal the properties ConstructionalParts.2.cs registers
+		// under elliptical.
+		Ellipsoidal = elliptical,
 	}
 }
