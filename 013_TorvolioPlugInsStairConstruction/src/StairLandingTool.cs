@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.StairConstruction
             Result result = base.OnKeyDown(sender, e, viewMap);
 
             // With fewer than two points this returns Processed, so the tool keeps running.
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 // always create element on pressing enter or double-click
                 if (Poly.Points.Count >= 2)
@@ -131,7 +131,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 }
                 return Result.Processed;
             }
-            else if (result == Result.Abort)
+            else if (ToolStack.Kind(result) == ToolStack.Kind(Result.DeleteLast))
             {
                 // This discards the whole outline, not only its last point.
                 Poly.Points.Clear();

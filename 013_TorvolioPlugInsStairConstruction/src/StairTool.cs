@@ -161,7 +161,7 @@ namespace Torvolio.PlugIns.StairConstruction
             IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Tool.Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.FINISH))
             {
                 // A stair needs at least two points; with fewer the tool stays active instead of
                 // finishing.
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.StairConstruction
                 }
                 else return Result.OK;
             }
-            else if (result == Tool.Result.Abort)
+            else if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.USER_ABORT))
             {
                 this.Poly.Points.Clear();
             }

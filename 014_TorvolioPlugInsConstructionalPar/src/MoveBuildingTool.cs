@@ -243,13 +243,13 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 				// post-process
 				if (        aborted == false
-				         && result == Result.Done)
+				         && ToolStack.Kind(result) == ToolStack.Kind(Result.CalledEndToolAutomatically))
 					ApplyTranslation();
 
 				// A finish that was not aborted reports Processing, so the tool stays active after
 				// the base class finish.
 				if (aborted == false)
-					return Result.GoOn;
+					return Result.Processing;
 
 				return result;
 			}

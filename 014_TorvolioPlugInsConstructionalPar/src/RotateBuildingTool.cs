@@ -226,12 +226,12 @@ namespace Torvolio.PlugIns.ConstructionalParts
 
 				// post-process
 				if (        aborted == false
-				         && result == Result.Done)
+				         && ToolStack.Kind(result) == ToolStack.Kind(Result.CalledEndToolAutomatically))
 					ApplyRotation();
 
 				// A finish that was not aborted reports Processing, so the tool stays active.
 				if (aborted == false)
-					return Result.GoOn;
+					return Result.Processing;
 
 				return result;
 			}

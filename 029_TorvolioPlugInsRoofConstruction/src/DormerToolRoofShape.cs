@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.RoofConstruction
       catch (Exception ex)
       {
         Logging.Log(this, ex.StackTrace, LoggingType.Error);
-        return Tool.Result.Abort;
+        return Tool.Result.Error;
       }
     }
 

@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result res = base.TransferPoint (point);
-			if(res == Torvolio.CyCore.Tools.Tool.Result.Done)
+			if(ToolStack.Kind(res) == ToolStack.Kind(Torvolio.CyCore.Tools.Tool.Result.Finished))
 			{
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
 				return Tool.Result.Finished;
@@ -67,11 +67,11 @@ namespace Torvolio.PlugIns.RoofConstruction
 		public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result res = base.OnKeyDown (sender, e, viewMap);
-			if (res == Tool.Result.Done)
+			if (ToolStack.Kind(res) == ToolStack.Kind(Tool.Result.Finished))
 			{
 				RoofToolUtil.CreateAndInsertRoof(this.document, this.foil, this.undoText, this.Poly, this.properties);
 			}
-			else if (res == Tool.Result.Abort)
+			else if (ToolStack.Kind(res) == ToolStack.Kind(Tool.Result.Aborted))
 				this.Poly.Points.Clear();
 
 			return res;

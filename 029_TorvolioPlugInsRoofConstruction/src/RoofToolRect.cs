@@ -36,7 +36,7 @@ namespace Torvolio.PlugIns.RoofConstruction
 		{
 			Tool.Result res = base.TransferPoint (point);
 
-			if (res == Torvolio.CyCore.Tools.Tool.Result.Done)
+			if (ToolStack.Kind(res) == ToolStack.Kind(Torvolio.CyCore.Tools.Tool.Result.Finished))
 			{
 				// Rechteckspitzen immer in einer z-Ebene festlegen, unabhängig von der vom Fenster abgefragten z-Koordinate
 				Vector3 p2 = new Vector3(this.Points[0]);

@@ -44,7 +44,7 @@ namespace Torvolio.PlugIns.RoofConstruction
         public override void OnDataReceived(Result result)
         {
             cancelled = false;
-            if (result == Result.Abort || result == Result.Abort)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.CANCEL) || result == Result.DESCRIBED_CANCEL)
             {
                 cancelled = true;
             }

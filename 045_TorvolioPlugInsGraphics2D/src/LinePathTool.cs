@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.Graphics2D
             Tool.Result result = base.OnKeyDown(sender, e, viewMap);
             // Success from the base means the path is complete. It is created here and None is
             // returned in place of Success.
-            if (result == Tool.Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Success))
             {
                 // Create Object
                 CreateLinePath();
@@ -93,7 +93,7 @@ namespace Torvolio.PlugIns.Graphics2D
         public override Tool.Result Finish(bool aborted)
         {
             Tool.Result result = base.Finish(aborted);
-            if (result == Tool.Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Success))
             {
                 // Create Object
                 CreateLinePath();
@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.Graphics2D
         {
             // call parent event handler
             Tool.Result result = base.TransferPoint(point);
-            if (result == Tool.Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Success))
             {
                 // Create Object
                 CreateLinePath();

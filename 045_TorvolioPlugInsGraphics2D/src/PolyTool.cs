@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.Graphics2D
 			Result result = base.OnKeyDown(sender, e, viewMap);
 			// After inserting, the points are cleared and Wait is returned so the tool starts a
 			// new polygon. Finish and TransferPoint follow the same pattern.
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				InsertPoly();
 				Poly.Points.Clear();
@@ -53,7 +53,7 @@ namespace Torvolio.PlugIns.Graphics2D
 		public override Result Finish(bool aborted)
 		{
 			Result result = base.Finish(aborted);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				InsertPoly();
 				Poly.Points.Clear();
@@ -65,7 +65,7 @@ namespace Torvolio.PlugIns.Graphics2D
 		protected override Result TransferPoint(Vector3 point)
 		{
 			Result result = base.TransferPoint (point);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				InsertPoly();
 				Poly.Points.Clear();

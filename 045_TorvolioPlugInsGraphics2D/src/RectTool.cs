@@ -41,7 +41,7 @@ namespace Torvolio.PlugIns.Graphics2D
 
 		protected override Result TransferPoint(Vector3 point)
 		{
-			if (base.TransferPoint(point) == Result.Done)
+			if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.Completed))
 			{
 				InsertRect();
 				// Points and Count are both reset so the next click starts a new rectangle. Wait

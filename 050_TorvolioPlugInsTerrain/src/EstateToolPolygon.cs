@@ -81,7 +81,7 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown (sender, e, viewMap);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				ConstructEstate();
 				return Result.OK;
@@ -92,7 +92,7 @@ namespace Torvolio.Plugins.Terrain
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result result = base.TransferPoint (point);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				ConstructEstate();
 				return Result.OK;

@@ -67,7 +67,7 @@ namespace Torvolio.Plugins.Terrain
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result result = base.TransferPoint (point);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				ConstructRectEstate();
 				return Result.OK;

@@ -127,7 +127,7 @@ namespace Torvolio.Plugins.Terrain
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			Tool.Result result = base.TransferPoint (point);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				ConstructSplineEstate();
 			}
@@ -137,7 +137,7 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown (sender, e, viewMap);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Completed))
 			{
 				ConstructSplineEstate();
 				return Result.OK;

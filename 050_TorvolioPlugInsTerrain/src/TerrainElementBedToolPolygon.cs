@@ -119,7 +119,7 @@ namespace Torvolio.Plugins.Terrain
 		{
 			// A bed is created when this point completes the closed polygon.
 			var result = base.TransferPoint(point);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
 			{
 				CreateBed();
 			}
@@ -136,7 +136,7 @@ namespace Torvolio.Plugins.Terrain
 		public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			var result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
 			{
 				// The bed is created here, and the finished state is reported to the caller as
 				// NoAction.

@@ -150,7 +150,7 @@ namespace Torvolio.Plugins.Terrain
 		{
 			Tool.Result result = base.TransferPoint(point);
 
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Succeeded))
 				InsertPoly();
 
 			return result;
@@ -160,7 +160,7 @@ namespace Torvolio.Plugins.Terrain
 		public override Tool.Result OnKeyDown(object sender, SysForm.KeyEventArgs e, CyCore.IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Succeeded))
 			{
 				InsertPoly();
 				// After an insert triggered by a key, Failed is returned rather than Succeeded.

@@ -114,7 +114,7 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.TransferPoint(point);
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finish))
             {
                 CreateRiverFromPoly();
             }
@@ -126,7 +126,7 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.OnKeyDown(sender, e, viewMap);
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finish))
             {
                 CreateRiverFromPoly();
                 // The key that ended the path is consumed after the river is created, so it goes

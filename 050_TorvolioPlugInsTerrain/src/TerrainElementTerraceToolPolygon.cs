@@ -74,7 +74,7 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.TransferPoint(point);
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finish))
             {
                 CreateTerraceForPoly();
             }
@@ -86,7 +86,7 @@ namespace Torvolio.Plugins.Terrain
         {
             var result = base.OnKeyDown(sender, e, viewMap);
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finish))
             {
                 // The key that closed the outline is consumed after the terrace is created.
                 CreateTerraceForPoly();

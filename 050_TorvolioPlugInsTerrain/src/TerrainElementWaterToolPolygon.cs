@@ -69,7 +69,7 @@ namespace Torvolio.Plugins.Terrain
         public override Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Handled))
             {
                 this.CreateTerrainElementWater();
                 // Returns Handling instead of Handled so the tool stays active for the next
@@ -90,7 +90,7 @@ namespace Torvolio.Plugins.Terrain
         protected override Tool.Result TransferPoint(Vector3 point)
         {
             Result result = base.TransferPoint(point);
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Handled))
             {
                 this.CreateTerrainElementWater();
             }

@@ -46,7 +46,7 @@ namespace Torvolio.Plugins.Terrain
         {
             Tool.Result result = base.TransferPoint(point);
 
-            if (result == Tool.Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Complete))
             {
                 // The picked points are flattened to 2D; any height of the picks is dropped from
                 // the line.

@@ -43,7 +43,7 @@ namespace Torvolio.Plugins.Terrain
             Result result = base.TransferPoint(point);
 
             // Only Finished means both points exist; Points[0] and Points[1] are read below.
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 Props.Line = new Line2(new Vector2(Points[0]), new Vector2(Points[1]));
                 // Set before the dialog and cleared only after OK.

@@ -73,7 +73,7 @@ namespace Torvolio.Plugins.Terrain
         {
             Result result = base.TransferPoint(point);
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 PlaceHill();
                 return Result.Continue;
@@ -85,7 +85,7 @@ namespace Torvolio.Plugins.Terrain
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 PlaceHill();
                 return Result.Continue;

@@ -41,7 +41,7 @@ namespace Torvolio.Plugins.Terrain
         {
             Tool.Result result = base.TransferPoint(point);
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Close))
             {
 
                 // Normalize the two dragged corners so the rectangle works for a drag in any

@@ -69,7 +69,7 @@ namespace Torvolio.Plugins.Terrain
             // Only a completed rectangle (both points placed) opens the dialog; every other result
             // is passed back unchanged.
             Tool.Result result = base.TransferPoint(point);
-            if(result == Tool.Result.Done)
+            if(ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.rDone))
             {
                 // The lower-left corner and absolute sizes make the rectangle the same whichever
                 // corner was dragged first. For points (5,8) and (2,3) this gives Rect2(2, 3, 3,

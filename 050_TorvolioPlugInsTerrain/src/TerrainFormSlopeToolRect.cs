@@ -69,7 +69,7 @@ namespace Torvolio.Plugins.Terrain
 
             Result res = base.TransferPoint(point);
 
-            if (res == Result.Done)
+            if (ToolStack.Kind(res) == ToolStack.Kind(Result.Success))
             {
                 double left = Math.Min(Points[0].x, Points[1].x);
                 double top = Math.Min(Points[0].y, Points[1].y);

@@ -43,7 +43,7 @@ internal class CasementTool : ToolRectangle {
   /// </summary>
   protected override Result TransferPoint (Vector3 point) {
     Result result = base.TransferPoint (point);
-    if (result == Result.Done) {
+    if (ToolStack.Kind(result) == ToolStack.Kind(Result.DoneAccepted)) {
       EnsureNodeCoordinates ();
       Points.Clear ();
       Count = 0;

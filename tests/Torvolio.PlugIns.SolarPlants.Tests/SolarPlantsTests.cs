@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tests
                 // a click beside the roof places nothing, and the tool goes on
                 Assert.Equal(Tool.Result.Nothing, ProgramWindow.Point(20, 20));
                 Assert.Empty(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
-                Assert.Equal(Tool.Result.Done, ProgramWindow.Point(5, 1.5));
+                Assert.Equal(Tool.Result.Ok, ProgramWindow.Point(5, 1.5));
 
                 BaseSolarPlant plant = Assert.Single(doc.FindBaseObjectsByType<BaseSolarPlant>(false, null));
                 int count = plant.PlantProps.GetNumberOfModules();

@@ -178,7 +178,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 		public override Result Finish(bool aborted)
 		{
 			Result result = base.Finish(aborted);
-			if (!aborted && result == Result.Done)
+			if (!aborted && ToolStack.Kind(result) == ToolStack.Kind(Result.eTerminateTool))
 			{
 				Copy();
 			}
@@ -187,7 +187,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 			{
 				return result;
 			}
-			return Result.GoOn;
+			return Result.eOk;
 		}
 
 		/// <summary>

@@ -259,7 +259,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
             }
             else
             {
-                return Result.GoOn;
+                return Result.proceed;
             }
         }
 

@@ -196,7 +196,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
         public override Result Finish(bool aborted)
         {
             var result = base.Finish(aborted);
-            var flag = !aborted && result == Result.Done;
+            var flag = !aborted && ToolStack.Kind(result) == ToolStack.Kind(Result.rFinish);
             if (flag)
             {
                 ApplyTranslation();

@@ -130,14 +130,14 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
 
             if (!aborted)
             {
-                if (result == Result.Done)
+                if (ToolStack.Kind(result) == ToolStack.Kind(Result.End))
                 {
                     this.Move();
                 }
             }
 
             // A non-aborted finish always reports Error, even after a successful Move.
-            return aborted ? result : Result.GoOn;
+            return aborted ? result : Result.Error;
         }
 
         /// <summary>

@@ -183,7 +183,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Building
                 // it stays active.
                 Tool.Result result = ParentTool.Finish(false);
                 ToolStack toolStack = ParentTool.Document.ToolStack;
-                if ((toolStack != null) && (result != Tool.Result.Abort) && (result != Tool.Result.GoOn))
+                if ((toolStack != null) && (ToolStack.Kind(result) != ToolStack.Kind(Tool.Result.CANCEL)) && (ToolStack.Kind(result) != ToolStack.Kind(Tool.Result.ERROR)))
                 {
                     toolStack.Pop(result);
                 }

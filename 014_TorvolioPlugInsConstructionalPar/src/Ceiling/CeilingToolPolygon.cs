@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     protected override Result TransferPoint(Vector3 point)
     {
       var rslt = base.TransferPoint(point);
-      if(rslt == Result.Done)
+      if(ToolStack.Kind(rslt) == ToolStack.Kind(Result.Finish))
       {
         // Duplicate points from repeated clicks are removed before the polygon is turned into a
         // ceiling profile.
@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
     {
       var rslt = base.OnKeyDown(sender, e, viewMap);
-      if(rslt == Result.Done)
+      if(ToolStack.Kind(rslt) == ToolStack.Kind(Result.Finish))
       {
         Finish();
         Poly.Points.Clear();

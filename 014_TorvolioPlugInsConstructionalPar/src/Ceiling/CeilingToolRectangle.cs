@@ -66,7 +66,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Ceiling
     protected override Result TransferPoint(Vector3 point)
     {
       var rslt = base.TransferPoint(point);
-      if(rslt == Result.Done)
+      if(ToolStack.Kind(rslt) == ToolStack.Kind(Result.Finish))
       {
         Finish();
         // The point list and count are both reset so the next rectangle starts from its first

@@ -74,7 +74,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Chimney
       // Reset on every result so only a cancel or abort from the nested tool ends this tool on its
       // next activation.
       finish = false;
-      if(result == Result.Abort || result == Result.Abort)
+      if(result == Result.Cancel || result == Result.Abort)
       {
         finish = true;
         return;

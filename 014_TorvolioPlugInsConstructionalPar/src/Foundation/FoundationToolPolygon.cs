@@ -80,7 +80,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     protected override Tool.Result TransferPoint(Vector3 point)
     {
       Tool.Result result = base.TransferPoint(point);
-      if (result == Tool.Result.Done)
+      if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Finished))
       {
         // Repeated points are removed first so the closed outline has no zero-length edges.
         this.Poly.RemoveDuplicates();
@@ -94,7 +94,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     public override Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
     {
       Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-      if (result == Tool.Result.Done)
+      if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Finished))
       {
         this.InsertFoundation();
         this.Poly.Points.Clear();

@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Foundation
     protected override Tool.Result TransferPoint(Vector3 point)
     {
       Tool.Result result = base.TransferPoint(point);
-      if (result == Tool.Result.Done)
+      if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Finished))
       {
         this.InsertFoundation();
         this.Points.Clear();

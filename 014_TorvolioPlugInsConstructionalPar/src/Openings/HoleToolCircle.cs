@@ -104,7 +104,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// There is an insertion object available. Transfer the point.
 			Tool.Result result = base.TransferPoint(point);
 
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Finish))
 			{
 				if (insertionObject == null)
 				{

@@ -110,7 +110,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			//tool is still running - collect points
 			this._insertionObject = this._originalInsertionObj;
 			Tool.Result result = base.TransferPoint(point);
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Completed))
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
@@ -121,7 +121,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 		public override Tool.Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
 		{
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Completed))
 			{
 				ExecuteInsertion();
 				Poly.Points.Clear();
@@ -294,7 +294,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Openings
 			// target.
 			this._insertionObject = this._originalInsertionObj;
 			Tool.Result result = base.TransferPoint(point);
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Completed))
 			{
 				//case of missing insertion object
 				if (this._insertionObject == null)

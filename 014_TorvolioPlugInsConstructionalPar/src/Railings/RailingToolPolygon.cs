@@ -195,7 +195,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 			}
 		    }
 		// Otherwise Transfer keeps the tool collecting points.
-		if( result == Result.Done && Poly.IsValid)
+		if( ToolStack.Kind(result) == ToolStack.Kind(Result.Success) && Poly.IsValid)
 		    { 
 		    CreateRailing();
 		    return Result.Success ;
@@ -328,7 +328,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Railings
 		{
 		Result result = base.OnKeyDown( sender, e, viewMap );
 
-		if( result == Result.Done )
+		if( ToolStack.Kind(result) == ToolStack.Kind(Result.Success) )
 		    {
 		    CreateRailing();
 		    return Result.Success;

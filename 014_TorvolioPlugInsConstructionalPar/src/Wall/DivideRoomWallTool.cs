@@ -85,7 +85,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         protected override Result TransferPoint(Vector3 point)
         {
             // A wall is inserted only when the base tool reports a complete point pair.
-            if (base.TransferPoint(point) == Result.Done)
+            if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.Complete))
             {
                 BStory story = AECManager.GetStoryFromFoil(document, foil);
                 if (story == null)

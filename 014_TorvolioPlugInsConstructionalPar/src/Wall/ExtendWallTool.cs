@@ -48,7 +48,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
         public override Result Finish(bool aborted)
         {
             Result result = base.Finish(aborted);
-            if (!aborted && result == Result.Done)
+            if (!aborted && ToolStack.Kind(result) == ToolStack.Kind(Result.Complete))
                 DoExtendWall();
             return result;
         }
@@ -137,7 +137,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
             // First click picks the wall; later clicks give the new end point.
             if (wall == null)
             {
-                if (base.TransferPoint(point) == Result.GoOn)
+                if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.Continue))
                 {
                     if (CurrentWall == null)
                         return Result.InProgress;

@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall {
                 // so a failed finish leaves the tool active.
                 Tool.Result result = ExtendTool.Finish(false);
                 ToolStack toolStack = ParentTool.Document.ToolStack;
-                if (toolStack != null && result != Tool.Result.GoOn) {
+                if (toolStack != null && ToolStack.Kind(result) != ToolStack.Kind(Tool.Result.Failed)) {
                     toolStack.Pop(result);
                 }
             }

@@ -118,7 +118,7 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
                 Tool.Result result = base.TransferPoint(point);
                 // A wall is taken only when the chooser reports that it has finished. Either way
                 // the tool carries on.
-                if(result == Tool.Result.Object)
+                if(ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.CHOOSE_FINISH))
                 {
                     if(CurrentWall != null)
                     {

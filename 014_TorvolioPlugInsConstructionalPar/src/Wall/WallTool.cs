@@ -416,11 +416,11 @@ namespace Torvolio.PlugIns.ConstructionalParts.Wall
 			// A normal finish from the base key handling is swallowed, so keys do not end the
 			// tool. A key that ends the input at Count 0 closes the options window and, when
 			// numeric finishing is on, opens the numeric input.
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.NORMAL_FINISH))
 			{
 				return Tool.Result.DONT_CARE;
 			}
-			if (result == Tool.Result.GoOn && Count == 0)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.DONT_CARE) && Count == 0)
 			{
 				if (optionsControl != null)
 				{

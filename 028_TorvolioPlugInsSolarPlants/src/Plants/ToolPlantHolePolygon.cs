@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     {
       //if we recieved a valid point, then check for the resulting polygon for closure,
       //closes the poly when the points are identical
-      if (base.TransferPoint(point) == Tool.Result.Done && this.Poly.IsValid)
+      if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Tool.Result.Success) && this.Poly.IsValid)
       {
         //try creating the hole
         if (this.CreateNewSolarHole())
@@ -105,7 +105,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
       var retval = base.OnKeyDown(sender, e, viewMap);
 
       //if ENTER/Return key was pressed, we are closing the polygon for a hole, if all prerequisites are met
-      if (retval == Tool.Result.Done)
+      if (ToolStack.Kind(retval) == ToolStack.Kind(Tool.Result.Success))
       {
         //try creating the hole
         if (this.CreateNewSolarHole())

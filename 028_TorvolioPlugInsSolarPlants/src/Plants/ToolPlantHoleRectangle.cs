@@ -40,7 +40,7 @@ namespace Torvolio.PlugIns.SolarPlants.Plants
     {
       //if we recieved a valid point, then check for the resulting polygon for closure,
       //closes the poly when the points are identical
-      if (base.TransferPoint(point) == Result.Done && Points.Count >= 2 && this.Solar != null)
+      if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.Success) && Points.Count >= 2 && this.Solar != null)
       {
         //lets try getting a valid reference plane
         if (hole == null)

@@ -613,7 +613,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
         if (modified) document.EnableAllViewMans(true);
       }
       // Ok is returned even when insertion failed and a message was shown or the error was logged.
-      return Result.Done;
+      return Result.Ok;
     }
    }
 }

@@ -177,7 +177,7 @@ namespace Torvolio.PlugIns.SolarPlants.Tools
             SolarPlants.DebugSave(plant);
           }
 
-          return Result.Done;
+          return Result.Ok;
         }
       }
       return Result.Nothing;

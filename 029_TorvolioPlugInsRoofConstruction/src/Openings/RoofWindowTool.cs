@@ -152,7 +152,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
 			{
 				BaseRoofWindow roofWindow = cursoringObject.Clone() as BaseRoofWindow;
 				if (roofWindow == null)
-					return Result.Abort;
+					return Result.Error;
 
 				// no invokation of AECElement.OnInsert is needed, since no new ElementGeometry is created...
 				roofWindow.SetInsertionParent(null);

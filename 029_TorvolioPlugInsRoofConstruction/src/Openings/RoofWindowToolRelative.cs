@@ -43,7 +43,7 @@ namespace Torvolio.PlugIns.RoofConstruction.Openings
         {
             // A NewOperation result from the nested tool moves on to step 1, so the next point is
             // placed as a window.
-            if (result == Result.Point)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.NewOperation))
                 this.step = 1;
 
             base.OnDataReceived(result);

@@ -63,7 +63,7 @@ namespace Torvolio.PlugIns.Graphics2D.Arrows
             // A free point from the base handler counts as handled here and is not passed further
             // up.
             if (keyDown == Result.YesPointFree) return Result.OK;
-            if (keyDown == Result.GoOn)
+            if (ToolStack.Kind(keyDown) == ToolStack.Kind(Result.OK))
             {
                 // Once no point is pending, a handled key also closes the tool options window.
                 if (Count == 0 && optionsControl != null)

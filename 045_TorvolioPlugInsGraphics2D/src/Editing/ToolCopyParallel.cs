@@ -98,7 +98,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
     {
       Result ret = base.Finish(aborted);
 
-      if (!aborted && ret == Result.Done)
+      if (!aborted && ToolStack.Kind(ret) == ToolStack.Kind(Result.DataReceivedAbortCurrActionAndFinish))
       {
         // Zero copies or no source object finish without an undo entry.
         if (this.sourceObject == null || this.options.NumberOfCopies == 0)

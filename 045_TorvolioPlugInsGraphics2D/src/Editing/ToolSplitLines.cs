@@ -89,7 +89,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 		public override Result Finish(bool aborted)
 		{
 			Result result = base.Finish(aborted);
-			if(!aborted && result == Result.Done)
+			if(!aborted && ToolStack.Kind(result) == ToolStack.Kind(Result.Success))
 			{
 				CursorSplitLines loc = cursor as CursorSplitLines;
 				// Finishing with no piece marked leaves the drawing unchanged.
@@ -159,7 +159,7 @@ namespace Torvolio.PlugIns.Graphics2D.Editing
 		{
 			
 			Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Success))
 			{
 				CursorSplitLines loc = cursor as CursorSplitLines;
 				if (loc == null || loc.SegmentsToDel.Count == 0)

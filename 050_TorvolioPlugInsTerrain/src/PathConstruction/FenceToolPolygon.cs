@@ -273,7 +273,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             }
 
             // Polygon finished - create fence
-            if (intermediateRes == Result.Done && Poly.IsValid)
+            if (ToolStack.Kind(intermediateRes) == ToolStack.Kind(Result.Finished) && Poly.IsValid)
             {
                 // Use this to create new hardcopy once transferred 
                 CreateToolPoly2();
@@ -413,7 +413,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             Result result = base.OnKeyDown(sender, e, viewMap);
 
 
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
 
                 // Insert intermediate points along the last segment
@@ -429,7 +429,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             }
 
             // Cancelled via keyboard
-            if (result == Torvolio.CyCore.Tools.Tool.Result.GoOn)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Torvolio.CyCore.Tools.Tool.Result.Failed))
             {
                 ToolConstraintStack.Clear();
             }

@@ -145,7 +145,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             {
                 this.planes.Clear();
             }
-            if ((result == Result.Done) && this.Poly.IsValid)
+            if ((ToolStack.Kind(result) == ToolStack.Kind(Result.Finished)) && this.Poly.IsValid)
             {
                 this.insertWall();
                 return Result.Finished;
@@ -277,7 +277,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
             Result result = base.OnKeyDown(sender, e, viewMap);
             // The last edge is subdivided only for a positive SegmentLength, before the wall is
             // built from the points.
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 if (base.SegmentLength > 0.0)
                 {
@@ -286,7 +286,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
                 this.insertWall();
                 return Result.Finished;
             }
-            if (result == Result.Abort)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.ReExecute))
             {
                 base.ToolConstraintStack.Clear();
             }

@@ -80,7 +80,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         protected override Result TransferPoint(Vector3 point)
         {
             Result result = base.TransferPoint(point);
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 this.insertEstate();
                 return Result.FirstPointFinished;
@@ -91,7 +91,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 this.insertEstate();
                 return Result.FirstPointFinished;

@@ -160,7 +160,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		{
 			Result result = base.TransferPoint(point);
 
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
 				CreateOuterWall();
 
 			return result;
@@ -170,7 +170,7 @@ namespace Torvolio.PlugIns.Terrain.PathConstruction
 		{
 			Result result = base.OnKeyDown(sender, e, viewMap);
 
-			if (result == Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
 			{
 				CreateOuterWall();
 

@@ -121,7 +121,7 @@ namespace Torvolio.CyCore.Tools
 
             // GoOn means the tool keeps running, so it is only popped from the tool stack once
             // it has finished.
-            if (result != Tool.Result.GoOn)
+            if (ToolStack.Kind(result) != ToolStack.Kind(Tool.Result.NotDone))
             {
                 Tool tool = ParentTool.Document.ToolStack.Pop(result);
             }

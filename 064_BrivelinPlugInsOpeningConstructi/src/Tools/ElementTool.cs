@@ -47,7 +47,7 @@ public class ElementTool : ToolTwoPoints {
   /// </summary>
   protected override Result TransferPoint (Vector3 point) {
     Result result = base.TransferPoint (point);
-    if (result == Result.Done) {
+    if (ToolStack.Kind(result) == ToolStack.Kind(Result.DoneAccepted)) {
       EnsureNodeCoordinates ();
       startPoint = null;
       count = 0;

@@ -77,7 +77,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         {
             Result result = base.TransferPoint(point);
 
-            if ((NeedsOperand || AddsOperand) && result == Result.Object)
+            if ((NeedsOperand || AddsOperand) && ToolStack.Kind(result) == ToolStack.Kind(Result.ObjectFound))
             {
                 var processed = resultingObject as BaseSolidConstruction;
                 if (processed == null)
@@ -135,7 +135,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result result = base.OnKeyDown(sender, e, viewMap);
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finish))
             {
                 if (!PerformOperation()) return Result.None;
                 return Result.Finish;

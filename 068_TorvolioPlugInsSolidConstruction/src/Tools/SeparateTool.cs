@@ -65,7 +65,7 @@ public class SeparateTool : ToolChooseObject {
         // The base tool performs the hit test; only a ResultingObject result carries an object
         // worth taking as operand.
         Tool.Result res = base.TransferPoint(point);
-        if (NeedsOperand && res == Result.Object) {
+        if (NeedsOperand && ToolStack.Kind(res) == ToolStack.Kind(Result.ResultingObject)) {
             // the base tool found a suitable object
             operand = resultingObject as BaseSolidConstruction;
         }

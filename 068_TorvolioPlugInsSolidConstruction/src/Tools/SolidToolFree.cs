@@ -275,7 +275,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
     }
 
     // A finished valid polygon ends the input and builds the solid straight away.
-    if (transferPointResult == Result.Done && Poly.IsValid)
+    if (ToolStack.Kind(transferPointResult) == ToolStack.Kind(Result.Good) && Poly.IsValid)
     {
       CreateSolids();
       return Result.Good;
@@ -436,7 +436,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
   {
     Result result = base.OnKeyDown(sender, e, viewMap);
 
-    if (result == Result.Done)
+    if (ToolStack.Kind(result) == ToolStack.Kind(Result.Good))
     {
       // Splits the last leg before the solid is built from the points.
       if (SegmentLength > 0) CreateSegments();
@@ -444,7 +444,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       return Result.Good;
     }
 
-    if (result == Result.Abort)
+    if (ToolStack.Kind(result) == ToolStack.Kind(Result.Reset))
     {
       this.ToolConstraintStack.Clear();
     }

@@ -111,7 +111,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       object sender, System.Windows.Forms.KeyEventArgs e, Torvolio.CyCore.IViewMapGeo viewMap)
     {
       Torvolio.CyCore.Tools.Tool.Result toolResult = base.OnKeyDown (sender, e, viewMap);
-      if (Torvolio.CyCore.Tools.Tool.Result.Done == toolResult)
+      if (Torvolio.CyCore.Tools.ToolStack.Kind(Torvolio.CyCore.Tools.Tool.Result.Finished) == Torvolio.CyCore.Tools.ToolStack.Kind(toolResult))
       {
         this.Create ();
         return Torvolio.CyCore.Tools.Tool.Result.Finished;

@@ -82,7 +82,7 @@ public class SolidToolPolygon : ToolPolygon {
     /// See <see cref="Tool.TransferPoint"/> for details.
     /// </returns>
     protected override Tool.Result TransferPoint(Vector3 point) {
-        if (base.TransferPoint(point) == Result.Done) {
+        if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.ObjectTransferred)) {
             // A closed but invalid polygon is neither built nor ended.
             if (Poly.IsValid) {
                 CreateElement();
@@ -133,7 +133,7 @@ public class SolidToolPolygon : ToolPolygon {
     /// </summary>
     public override Result OnKeyDown(object sender, System.Windows.Forms.KeyEventArgs e, IViewMapGeo viewMap) {
         Result res = base.OnKeyDown(sender, e, viewMap);
-        if (res == Result.Done) {
+        if (ToolStack.Kind(res) == ToolStack.Kind(Result.ObjectTransferred)) {
             CreateElement();
             return Result.ObjectTransferred;
         } else {

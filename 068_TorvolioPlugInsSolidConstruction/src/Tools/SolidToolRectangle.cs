@@ -91,7 +91,7 @@ public class SolidToolRectangle : ToolRectangle {
     /// See <see cref="Tool.TransferPoint"/> for details.
     /// </returns>
     protected override Tool.Result TransferPoint(Vector3 point) {
-        if (base.TransferPoint(point) == Result.Done) {
+        if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.ObjectTransferred)) {
             // A rectangle needs two corner points, and the solid is centred on the midpoint
             // between them.
             if (Points.Count >= 2) {

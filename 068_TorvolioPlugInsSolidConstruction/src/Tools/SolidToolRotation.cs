@@ -60,7 +60,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
 
     protected override Tool.Result TransferPoint (Vector3 point)
     {
-      if (Tool.Result.Done == base.TransferPoint (point))
+      if (ToolStack.Kind(Tool.Result.Finished) == ToolStack.Kind(base.TransferPoint (point)))
       {
         this.Create ();
         return Tool.Result.Finished;

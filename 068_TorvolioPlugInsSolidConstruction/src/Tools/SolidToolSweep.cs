@@ -116,7 +116,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
         this.planes.Add (this.referencePlane);
 
       // An invalid polygon never creates a solid, even when the base reports Finished.
-      if (Torvolio.CyCore.Tools.Tool.Result.Done == result && this.Poly.IsValid)
+      if (Torvolio.CyCore.Tools.ToolStack.Kind(Torvolio.CyCore.Tools.Tool.Result.Finished) == Torvolio.CyCore.Tools.ToolStack.Kind(result) && this.Poly.IsValid)
       {
         this.Create ();
         return Torvolio.CyCore.Tools.Tool.Result.Finished;
@@ -150,7 +150,7 @@ namespace Torvolio.PlugIns.SolidConstruction.Tools
       object sender, System.Windows.Forms.KeyEventArgs e, Torvolio.CyCore.IViewMapGeo viewMap)
     {
       Torvolio.CyCore.Tools.Tool.Result toolResult = base.OnKeyDown (sender, e, viewMap);
-      if (Torvolio.CyCore.Tools.Tool.Result.Done == toolResult)
+      if (Torvolio.CyCore.Tools.ToolStack.Kind(Torvolio.CyCore.Tools.Tool.Result.Finished) == Torvolio.CyCore.Tools.ToolStack.Kind(toolResult))
       {
         this.Create ();
         return Torvolio.CyCore.Tools.Tool.Result.Finished;

@@ -59,7 +59,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         {
             // A polygon counts as finished only if the base tool reports NextTool and the polygon
             // is also valid. Any other case keeps collecting points.
-            if (base.TransferPoint(point) == Result.Done && Poly.IsValid)
+            if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.NextTool) && Poly.IsValid)
             {
                 if (TryAreaChange())
                     return Result.NextTool;
@@ -99,7 +99,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result res = base.OnKeyDown(sender, e, viewMap);
-            if (res == Result.Done)
+            if (ToolStack.Kind(res) == ToolStack.Kind(Result.NextTool))
             {
                 if (TryAreaChange())
                     return Result.NextTool;

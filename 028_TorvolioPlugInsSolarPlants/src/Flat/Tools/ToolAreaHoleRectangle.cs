@@ -47,7 +47,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
             Result res = base.TransferPoint(point);
             // The hole is cut only once two corners exist and an area was received. Without an
             // area, the points are simply accepted.
-            if (res == Result.Done && Points.Count >= 2 && mArea != null)
+            if (ToolStack.Kind(res) == ToolStack.Kind(Result.NextTool) && Points.Count >= 2 && mArea != null)
             {
                 if (referencePlane == null)
                     referencePlane = mArea.Props.Contour.GetPolygonPlane();

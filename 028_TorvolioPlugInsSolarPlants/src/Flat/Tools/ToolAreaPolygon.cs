@@ -72,7 +72,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
         protected override Result TransferPoint(Vector3 point)
         {
-            if (base.TransferPoint(point) == Result.Done && Poly.IsValid)
+            if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.NextTool) && Poly.IsValid)
             {
                 CreateObject();
                 return Result.NextTool;
@@ -147,7 +147,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)
         {
             Result res = base.OnKeyDown(sender, e, viewMap);
-            if (res == Result.Done)
+            if (ToolStack.Kind(res) == ToolStack.Kind(Result.NextTool))
             {
                 CreateObject();
                 return Result.NextTool;

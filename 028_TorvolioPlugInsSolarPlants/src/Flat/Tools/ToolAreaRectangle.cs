@@ -55,7 +55,7 @@ namespace Torvolio.PlugIns.SolarPlants.Flat.Tools
 
         protected override Result TransferPoint(Vector3 point)
         {
-            if (base.TransferPoint(point) == Result.Done && Points.Count >= 2)
+            if (ToolStack.Kind(base.TransferPoint(point)) == ToolStack.Kind(Result.NextTool) && Points.Count >= 2)
             {
                 // The origin is the midpoint of the two drawn corners. It is taken before the
                 // offset, so it matches the offset rectangle's centre only when the offset is even

@@ -114,7 +114,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Evaluation
 
 					smallBoarder = EvaluationLineElement.GetScaleBorder(scalePoints, evaProps.MaxAmplitudeHeight);
 				}
-				else if (retVal == Result.GoOn || Count == iSegments)
+				else if (Torvolio.CyCore.Tools.ToolStack.Kind(retVal) == Torvolio.CyCore.Tools.ToolStack.Kind(Result.NotFinished) || Count == iSegments)
 				{
 					// Clicks that end in another view than the start discard the line and end the
 					// tool without inserting.

@@ -273,7 +273,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
 			Tool.Result result2;
 			// Only when the base reports FINISHED, as after Enter, is the material applied.
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.FINISHED))
 			{
 				this.ApplyMaterial();
 				result2 = Tool.Result.FINISHED;

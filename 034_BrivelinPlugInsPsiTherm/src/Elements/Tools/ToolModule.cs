@@ -45,11 +45,11 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             PsiModuleSymbol obj = this.dragObject.Clone() as PsiModuleSymbol;
 
             if (obj == null)
-                return Result.GoOn;
+                return Result.error;
 
             CursorModule cursMod = cursor as CursorModule;
             if (cursMod == null)
-                return Result.GoOn;
+                return Result.error;
 
             bool b = document.DisableAllViewMans(ViewManEnableToggleFlags.all);
 

@@ -227,7 +227,7 @@ namespace Brivelin.PlugIns.PsiTherm.Elements.Tools
             {
                 // An error result from the base class on a non-aborted finish still applies the
                 // pending translation.
-                if (result == Result.GoOn)
+                if (result == Result.error)
                     DoTransform();
             }
 

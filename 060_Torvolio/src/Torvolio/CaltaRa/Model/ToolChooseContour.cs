@@ -116,7 +116,7 @@ namespace Torvolio.CaltaRa.Model
 			{	// Construction of gable foil has to be possible only if the gable contour
 				// is available.
 				resultingObject = this.outlineContours[this.currentContour];
-				return Result.Done;
+				return Result.SuccessFinished;
 			}
 			// Clicking outside every contour fails and does not finish the tool.
 			return Result.Failed;

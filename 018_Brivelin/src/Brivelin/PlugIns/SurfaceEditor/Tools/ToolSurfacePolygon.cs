@@ -104,7 +104,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			// Add the point first?
-			if (base.TransferPoint(point) == ( Tool.Result.Done ) )
+			if (ToolStack.Kind(base.TransferPoint(point)) == ( ToolStack.Kind(Tool.Result.IsDone) ) )
 			{
 				// If we have enoug points add the object and return done
 				if ( this.Poly.Points.Count >= 2)
@@ -155,7 +155,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		{
 			// Pass to the base class
 			Tool.Result result = base.OnKeyDown(sender, e, viewMap);
-			if (result == Tool.Result.Done)
+			if (ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.IsDone))
 			{
 				CreateObject();
 				return Tool.Result.IsDone;

@@ -91,7 +91,7 @@ namespace Brivelin.PlugIns.SurfaceEditor.Tools
 		protected override Tool.Result TransferPoint(Vector3 point)
 		{
 			// Add the point first?
-			if (base.TransferPoint(point) == ( Tool.Result.Done ) )
+			if (ToolStack.Kind(base.TransferPoint(point)) == ( ToolStack.Kind(Tool.Result.IsDone) ) )
 			{
 				// If we have enoug points add the object and return done
 				if ( this.Points.Count >= 2)

@@ -60,7 +60,7 @@ namespace DortaRo.Common.Tools.Roof
                 }
                 return Result.None;
             }
-            catch { return Result.Abort; }
+            catch { return Result.Error; }
         }
 
         public override Result OnKeyDown(object sender, KeyEventArgs e, IViewMapGeo viewMap)

@@ -56,7 +56,7 @@ namespace DortaRo.Common.Tools.Roof
                 }
                 return Result.None;
             }
-            catch { return Result.Abort; }
+            catch { return Result.Error; }
         }
 
         /// <summary>

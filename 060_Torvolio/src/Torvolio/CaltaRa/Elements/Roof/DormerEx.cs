@@ -596,7 +596,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
             catch (Exception ex)
             {
                 Logging.Log(this, ex);
-                return Result.Abort;
+                return Result.Error;
             }
         }
 

@@ -104,7 +104,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             // we have to screw back the extended part, because we use
             // reshaping for "resizing"
-            if (!aborted && result == Tool.Result.Done)
+            if (!aborted && ToolStack.Kind(result) == ToolStack.Kind(Tool.Result.Finished))
             {
                 // The wall was only stretched for preview, so its final geometry is written here
                 // as one reshape.

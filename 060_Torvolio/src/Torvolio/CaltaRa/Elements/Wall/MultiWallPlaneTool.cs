@@ -167,7 +167,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
             Tool.Result result = base.OnKeyDown(sender, e, viewMap);
 
             // finish
-            if (result == Result.Done)
+            if (ToolStack.Kind(result) == ToolStack.Kind(Result.Finished))
             {
                 this.CreatePolyList();
 

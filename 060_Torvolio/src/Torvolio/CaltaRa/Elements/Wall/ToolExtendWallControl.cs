@@ -89,7 +89,7 @@ namespace Torvolio.CaltaRa.Elements.Wall
 
             ToolStack toolStack = this.ParentTool.Document.ToolStack;
             // A Standard result means the tool keeps running, so it stays on the stack.
-            if (toolStack != null && result != Tool.Result.GoOn)
+            if (toolStack != null && ToolStack.Kind(result) != ToolStack.Kind(Tool.Result.Standard))
             {
                 toolStack.Pop(result);
             }
