@@ -707,7 +707,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         ridgeArgs.dBackCut = crease.RafterRidgeCutProjection;
                         ridgeArgs.dDrillDia = 0;
                         ridgeArgs.iLocation = paraSaw.RL;
-                        ridgeArgs.refPage = eRefPageTyp.eTop;
+                        ridgeArgs.refPage = eRefPageTyp.Top;
 
                         var mo = ridgeArgs.New_CNC();
                         var nodeHdl = n.CNC_PlaceMachineOperation(mo, ridgeArgs.locPt);

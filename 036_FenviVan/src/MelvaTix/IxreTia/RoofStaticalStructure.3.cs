@@ -250,7 +250,7 @@ namespace FenviVan.MelvaTix.IxreTia
 
                         default:
                            {
-                           NcPage page = new NcPage(parent , eRefPageTyp.eBottom , true);
+                           NcPage page = new NcPage(parent , eRefPageTyp.LOWER_EDGE , true);
 
                            Vector3 boardernormal = parent.Matrix.MultNormalNotNormalize(new Vector3(1.0 , 0.0 , 0.0));
                            Vector3 beamnormal = ((NcNode) c[0]).Matrix.MultNormalNotNormalize(new Vector3(1.0 , 0.0 , 0.0));

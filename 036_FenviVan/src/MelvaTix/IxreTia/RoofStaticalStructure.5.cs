@@ -773,7 +773,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     // side is -0.5 or 0.5, which picks the left or right face of this beam, at
                     // half its width.
                     PlanePN cutPlane = new PlanePN( page.GetPlaneXZ( side * page.sizeY));
-                    NcPage clippingPage = new NcPage( clippingNode, eRefPageTyp.eCenter, true);
+                    NcPage clippingPage = new NcPage( clippingNode, eRefPageTyp.Rib, true);
 
                     // assume widht of two edges
                     RayXYZ left = new RayXYZ( clippingPage.GetRay( -0.5 * clippingPage.sizeY, 0.0));
@@ -851,7 +851,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 p2 = temp;
             }
 
-            NcPage page = new NcPage( node, eRefPageTyp.eCenter, true);
+            NcPage page = new NcPage( node, eRefPageTyp.Rib, true);
             if ( !TieGetCuttingPlane( p1, p2, crsEdge1, -0.5, page, ref plane1))
             {
                 // Fallback: a vertical plane through the middle of the trimmer edge, with its

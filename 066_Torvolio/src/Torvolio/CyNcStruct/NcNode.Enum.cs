@@ -29,7 +29,34 @@ namespace Torvolio.CyNcStruct
 		ePage4Side	= 9,
 		Front		= 10,
 		Cross		= 11,
-		none		= 12
+		none		= 12,
+		/// <summary>Pages the first commit's beam, roof, bar and CAM classes name; each has its own value.</summary>
+		Auto		= 13,
+		Begin		= 14,
+		None		= 15,
+		BahnLast	= 16,
+		BahnFirst	= 17,
+		END			= 18,
+		RIGHT		= 19,
+		LEFT		= 20,
+		START		= 21,
+		UNKNOWN		= 22,
+		Top			= 23,
+		LOWER_EDGE	= 24,
+		Rib			= 25,
+		eBeam		= 26,
+		eYZ			= 27,
+		CrossCut	= 28,
+		WorkingPlan	= 29,
+		left		= 30,
+		center		= 31,
+		ePT_NCR_BP	= 32,
+		ePT_NCR_ML	= 33,
+		TopLeftBack	= 34,
+		NC_PAGE_XY	= 35,
+		NC_PAGE_XZ	= 36,
+		/// <summary>The bottom page: the first commit's house lap joints (036 MiviLio/NcStruct/CAM/HouseLapJoints/ParaBeamEndLap.cs) copy their default BOTTOM page with "//bottum referenced construction element".</summary>
+		BOTTOM		= eBottom
 	}
 
 	/// <summary>

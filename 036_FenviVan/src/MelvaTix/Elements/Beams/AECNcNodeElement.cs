@@ -412,7 +412,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     {
       try
       {
-        NcPage page = new NcPage(Bough, eRefPageTyp.eCenter, true);
+        NcPage page = new NcPage(Bough, eRefPageTyp.Auto, true);
         // The ray runs at mid width and at plus or minus half height of the auto reference page,
         // i.e. along the centre of the top or bottom face.
         return page.GetRay(0.5 * page.sizeY, 0.5 * page.sizeZ);
@@ -431,7 +431,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     {
       try
       {
-        NcPage page = new NcPage(Bough, eRefPageTyp.eCenter, true);
+        NcPage page = new NcPage(Bough, eRefPageTyp.Auto, true);
         return page.GetRay(0.5 * page.sizeY, -0.5 * page.sizeZ);
       }
       catch (Exception ex)
@@ -975,7 +975,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
           return false;
         }
-        NcPage page = new NcPage(Bough, eRefPageTyp.eFront, true);
+        NcPage page = new NcPage(Bough, eRefPageTyp.Begin, true);
         matrix = page.matrix;
         boxSize = new Vector3(page.sizeX, page.sizeY, page.sizeZ);
         return true;

@@ -384,7 +384,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
     {
       // The page is built without geometry features, so the rafter length it gives is the plain
       // length.
-      NcPage page = new NcPage(Bough, eRefPageTyp.eNULL, true);// Calculate general rafter length without geometry features
+      NcPage page = new NcPage(Bough, eRefPageTyp.None, true);// Calculate general rafter length without geometry features
 
       NcNode rafterElem = null;
       foreach (NcNode elem in Bough.Clients)
@@ -394,7 +394,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
         {
           // Only a valley or hip ridge cut child on the top page shifts the measurement ray. The
           // ray is then clipped to the edge end points projected onto it.
-          if (elem.RefPageTyp == eRefPageTyp.eTop)
+          if (elem.RefPageTyp == eRefPageTyp.BahnLast)
           {
             rafterElem = elem;
             break;
@@ -873,7 +873,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             {
               // The bottom groove is cut at 0.2 along the first face, at half depth. Its planes
               // are the roof planes shifted inward by each rafter thickness.
-              NcPage aBeam0 = new NcPage(beam, eRefPageTyp.eLeft);
+              NcPage aBeam0 = new NcPage(beam, eRefPageTyp.BahnFirst);
               Vector3 gelenkpunkt = aBeam0.matrix.MultPoint(new Vector3(0.2, 0.0, -0.5 * aBeam0.sizeZ));
 
               // compute two planes to suit the slope of both roof surfaces

@@ -80,10 +80,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     return (PlanePN)null;
                 NcPage[] ncPageArray = new NcPage[4]
                 {
-            new NcPage(tag1.Parent, eRefPageTyp.eBack),
-            new NcPage(tag1.Parent, eRefPageTyp.eRight),
-            new NcPage(tag1.Parent, eRefPageTyp.eLeft),
-            new NcPage(tag1.Parent, eRefPageTyp.eFront)
+            new NcPage(tag1.Parent, eRefPageTyp.END),
+            new NcPage(tag1.Parent, eRefPageTyp.RIGHT),
+            new NcPage(tag1.Parent, eRefPageTyp.LEFT),
+            new NcPage(tag1.Parent, eRefPageTyp.START)
                 };
                 // Picks, among the crossing beam's END, RIGHT, LEFT and START pages, the one whose
                 // reversed normal is closest to this page's normal. That gives the pair of faces
@@ -305,7 +305,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                 {
                     // Each ray carries its NcPage in Tag. GetEndPlane relies on this to reach the
                     // crossing beam's faces.
-                    NcPage pg = new NcPage(((AECNcNodeElement)obj).Bough, eRefPageTyp.eNULL);
+                    NcPage pg = new NcPage(((AECNcNodeElement)obj).Bough, eRefPageTyp.UNKNOWN);
                     RayXYZ rayXyz = pg.GetRay(0.0, 0.0);
                     rayXyz.Tag = pg;
                     cuttingRays.Add(rayXyz);
@@ -316,7 +316,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     AECNcNodeElement aecNcNodeElement;
                     if ((aecNcNodeElement = baseObject as AECNcNodeElement) != null)
                     {
-                        NcPage pg = new NcPage(aecNcNodeElement.Bough, eRefPageTyp.eNULL);
+                        NcPage pg = new NcPage(aecNcNodeElement.Bough, eRefPageTyp.UNKNOWN);
                         RayXYZ rayXyz = pg.GetRay(0.0, 0.0);
                         rayXyz.Tag = pg;
                         seperatingRays.Add(rayXyz);

@@ -596,7 +596,7 @@ namespace DortaRo.Elements.BarElements
                 if (!(Bough.Solids[0] is SolidBrick))
                     return false;
 
-                NcPage page = new NcPage(Bough, eRefPageTyp.eTop, true);
+                NcPage page = new NcPage(Bough, eRefPageTyp.WorkingPlan, true);
                 matrix = page.matrix;
                 boxSize = new Vector3(page.sizeX, page.sizeY, page.sizeZ);
                 return true;

@@ -165,7 +165,7 @@ namespace DortaRo.Elements.BarTools {
 				node.Tag = point.Clone() as CyMath.Vector3;
 				// povides some history.. point of intersection
 				if(CurrentViewMap.ViewMan is CyCore.ViewMan2D) {
-					NcPage page = new NcPage(elm.Bough, CyNcStruct.eRefPageTyp.eLeft, false);
+					NcPage page = new NcPage(elm.Bough, CyNcStruct.eRefPageTyp.left, false);
 					RayXYZ ray = page.GetRay(0.0, 0.0);
 					// Calculate the intersection point using a viewining ray.
 					Point pointDC = this.CurrentViewMap.WCtoDC(point);

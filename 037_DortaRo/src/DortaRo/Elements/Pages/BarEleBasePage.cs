@@ -187,7 +187,7 @@ namespace DortaRo.Elements.Pages
                         // Clone of the element's properties, kept so a cancel can restore them. It
                         // stays null if the element has none, and then cancel restores nothing.
                         props = ele.IBarNcBaseProperties?.Clone() as IBarNcBaseProperties;
-                        refPage = new NcPage(prop.Bough, eRefPageTyp.eCenter, true);
+                        refPage = new NcPage(prop.Bough, eRefPageTyp.center, true);
                         // The movement for each anchor is computed once here, before any edit, so
                         // every later anchor switch starts from the original section.
                         points[0] = prop.GetCrosssectionCenterMovement(0);

@@ -38,7 +38,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Birdmouths
         /// <summary>
         /// Defaults to eBeam; every builder copies it into the node's RefPageTyp.
         /// </summary>
-        public eRefPageTyp refPage = eRefPageTyp.eBottom;
+        public eRefPageTyp refPage = eRefPageTyp.eBeam;
 
       }
 }

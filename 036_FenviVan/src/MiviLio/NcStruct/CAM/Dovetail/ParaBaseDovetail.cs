@@ -12,7 +12,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Dovetail
      /// </summary>
      public int RL = 0;                                      // left or right (of the beam)
 
-     public eRefPageTyp refPage = eRefPageTyp.eFront;
+     public eRefPageTyp refPage = eRefPageTyp.eYZ;
      
     // Standard for Dovetail width
      public double dWidth = 0.030;           // Width: width of the dovetail, 7.5 mm cone on both sides

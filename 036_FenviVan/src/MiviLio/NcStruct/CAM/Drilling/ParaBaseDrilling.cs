@@ -13,7 +13,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Drilling
      /// <summary>
      /// Defaults to the YZ page; subclasses copy this into RefPageTyp.
      /// </summary>
-     public eRefPageTyp refPage = eRefPageTyp.eFront;
+     public eRefPageTyp refPage = eRefPageTyp.eYZ;
      
      public double dDrillDia = 0.01;
      public double dDepth = 0.1;

@@ -9,7 +9,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.HouseLapJoints
         /// <summary>
         /// Defaults to the bottom face; each New_CNC copies it to the node's RefPageTyp.
         /// </summary>
-        public eRefPageTyp refPage = eRefPageTyp.eBottom;
+        public eRefPageTyp refPage = eRefPageTyp.BOTTOM;
         /// <summary>
         /// Length, crossY and crossZ read and write the components of locPt, so they are not
         /// separate stored values.

@@ -15,7 +15,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.LogJoinery
 		public double crossZ
 		{ get{ return locPt.z; } set{ locPt.z = value; } }
 
-		public eRefPageTyp refPage = eRefPageTyp.eFront;		
+		public eRefPageTyp refPage = eRefPageTyp.CrossCut;		
 	#endregion
 	}
 }

@@ -54,7 +54,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.MortiseTenon
 			}
 		}
 
-		public eRefPageTyp refPage = eRefPageTyp.eRight;
+		public eRefPageTyp refPage = eRefPageTyp.RIGHT;
 		/// <summary>
 		/// Defaults used when a caller sets nothing; a mortise and its tenon are meant to share
 		/// this width.

@@ -3,7 +3,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.ScarfJointSimpleScarf
 	public class ParaBaseScarf : Torvolio.CyNcStruct.CAM.CncBasePara
 	{
 		// sets default reference to face
-		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
+		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Front;
 		
 		// left or right
 		public int RL = 0;

@@ -3,7 +3,7 @@ namespace FenviVan.MiviLio.NcStruct.CAM.Shoulders
 	public class ParaBaseShoulder : Torvolio.CyNcStruct.CAM.CncBasePara
 	{
 		// Standardmäßig Gesims
-		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.eFront;
+		public Torvolio.CyNcStruct.eRefPageTyp refPage = Torvolio.CyNcStruct.eRefPageTyp.Front;
 		/// <summary>
 		/// The value of RL is passed to the CNC parameter "RL" as a double.
 		/// </summary>

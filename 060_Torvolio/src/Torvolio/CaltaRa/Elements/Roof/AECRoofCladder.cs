@@ -1103,7 +1103,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				// The page links the edge and the node both ways. ComputeValleyJoinPlanes reads it
 				// back through edge.Info.NcComponent, so that lookup only works for flashings
 				// created here.
-				NcPage page = new NcPage(valleyNode, eRefPageTyp.eBottom, true);
+				NcPage page = new NcPage(valleyNode, eRefPageTyp.ePT_NCR_BP, true);
 				page.Tag = edge;
 				edge.Info.NcComponent = page;
 				((NcBaseNode)valleyNode).Tag = page;
@@ -1442,7 +1442,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					if (!cutter.ComputeCutPlanes(valleyEdge, ref cutRay, ref leftPlane, ref rightPlane)) {
 						continue;
 					}
-					PlanePN basePlane = new NcPage(valleyNode, eRefPageTyp.eBottom, true).GetPlaneXY(0.0);
+					PlanePN basePlane = new NcPage(valleyNode, eRefPageTyp.ePT_NCR_BP, true).GetPlaneXY(0.0);
 					leftPlane.InParallelDisplace(0.0 - roofElement.RoofProps.CladdingProps.ValleyFlushingOffset);
 					rightPlane.InParallelDisplace(0.0 - roofElement.RoofProps.CladdingProps.ValleyFlushingOffset);
 					CncSaws.CNC_PlaceSawValleyHipRidge(valleyNode, basePlane.Point, leftPlane, rightPlane);
@@ -1455,7 +1455,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 					// ML reference page instead of BP.
 					leftPlane.InParallelDisplace(0.02);
 					rightPlane.InParallelDisplace(0.02);
-					basePlane = new NcPage(valleyNode, eRefPageTyp.eCenter, true).GetPlaneXY(0.0);
+					basePlane = new NcPage(valleyNode, eRefPageTyp.ePT_NCR_ML, true).GetPlaneXY(0.0);
 					CncSaws.CNC_PlaceSawValleyHipRidge(valleyNode, basePlane.Point, leftPlane, rightPlane);
 				}
 				return true;

@@ -2084,7 +2084,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
             {
                 case PurlinHeadType.AngledCut:
                     {
-                        NcPage ncPage = new NcPage(refNode, eRefPageTyp.eTop);
+                        NcPage ncPage = new NcPage(refNode, eRefPageTyp.TopLeftBack);
                         Matrix34 matrix = ncPage.matrix;
                         bool flag = refNode.BeamIsPointOnBegin(m);
                         // The back cut is offset by a quarter of the beam depth (sizeZ).
@@ -2113,7 +2113,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                     }
                 case PurlinHeadType.Circle1:
                     {
-                        NcPage ncPage = new NcPage(refNode, eRefPageTyp.eTop);
+                        NcPage ncPage = new NcPage(refNode, eRefPageTyp.TopLeftBack);
                         Matrix34 matrix = ncPage.matrix;
                         bool flag = refNode.BeamIsPointOnBegin(m);
                         
@@ -2125,14 +2125,14 @@ namespace Torvolio.CaltaRa.Elements.Roof
                             profile.dDepth = Util.Min(0.03, ncPage.sizeZ / 8.0);
                             profile.dRadius = ncPage.sizeZ - 4.0 * profile.dDepth;
                             profile.dBackCut = Util.Min(0.03, ncPage.sizeZ / 8.0);
-                            profile.refPage = eRefPageTyp.eTop;
+                            profile.refPage = eRefPageTyp.TopLeftBack;
                         }
                         else if (ncPage.sizeZ > 0.159)
                         {
                             profile.dDepth = Util.Min(0.02, ncPage.sizeZ / 6.0);
                             profile.dRadius = ncPage.sizeZ - 4.0 * profile.dDepth;
                             profile.dBackCut = Util.Min(0.02, ncPage.sizeZ / 6.0);
-                            profile.refPage = eRefPageTyp.eTop;
+                            profile.refPage = eRefPageTyp.TopLeftBack;
                         }
                         else
                         {
@@ -2141,7 +2141,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                             profile.dDepth = Util.Min(0.02, ncPage.sizeZ/5.0);
                             profile.dRadius = ncPage.sizeZ - 2.5 * profile.dDepth;
                             profile.dBackCut = Util.Min(0.02, ncPage.sizeZ / 5.0);
-                            profile.refPage = eRefPageTyp.eTop;
+                            profile.refPage = eRefPageTyp.TopLeftBack;
                         }
                         if (flag)
                         {

@@ -144,7 +144,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                 RoofCrease crease = edge.Info.ParentSurface.Crease.CreaseDataReference as RoofCrease;
                 PrincipalCorniceProperties cornice = (crease != null) ? crease.Cornice : null;
 
-                NcPage page = new NcPage(vertBoard, eRefPageTyp.eCenter, false);
+                NcPage page = new NcPage(vertBoard, eRefPageTyp.NC_PAGE_XY, false);
                 Line2 la = section.BaseLine;
                 Vector2 dira = la.p2 - la.p1;
                 RayXYZ rayA = new RayXYZ(false, new Vector3(la.p1.x, la.p1.y, page.matrix.Origin.z), new Vector3(dira.x, dira.y, 0));
@@ -195,7 +195,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 
                 if (cornice.Typ == ePrincipalCorniceType.Typ1 || (cornice.Typ == ePrincipalCorniceType.Typ3 && hortBoard != null))
                 {
-                    PlanePN maxPlane = new NcPage(hortBoard, eRefPageTyp.eCenter, true).GetPlaneXZ(0);
+                    PlanePN maxPlane = new NcPage(hortBoard, eRefPageTyp.NC_PAGE_XZ, true).GetPlaneXZ(0);
                     // The saw is placed only when the board plane is not vertical, since with a
                     // normal z near zero it would not meet the cap at a usable angle.
                     if (Torvolio.CyMath.Util.Abs(maxPlane.Normal.z) > 0.0001)
@@ -341,7 +341,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                                 // The XZ page of the eaves board gives the cutting plane, so a
                                 // verge board meets the eaves front board flush instead of
                                 // overlapping it.
-                                PlanePN cutter1 = new NcPage(eavesBoard, eRefPageTyp.eCenter).GetPlaneXZ(0);
+                                PlanePN cutter1 = new NcPage(eavesBoard, eRefPageTyp.NC_PAGE_XZ).GetPlaneXZ(0);
                                 if (hortBoard != null)
                                     CncSaws.CNC_PlaceSaw(hortBoard, point, cutter1, null, 0, false);
                                 if (vertBoard == null)
