@@ -710,7 +710,7 @@ namespace ad
                     if (baseAxis.Dir.z < 0.0)
                     {
                         baseAxis = RayXYZ.Turn180(baseAxis);
-                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eTopRight, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eYHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                         startPlane = new PlanePN(baseAxis.Org, normal, null);
                         finalPlane = null;
                         // The reference point is the origin of the T4 page, one face of the beam.
@@ -719,7 +719,7 @@ namespace ad
                     }
                     else
                     {
-                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eTopLeft, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                        ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eXHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                         startPlane = new PlanePN(baseAxis.Org, normal, null);
                         finalPlane = null;
                         referencePoint = new NcPage(ncNode, eRefPageTyp.eTop, middel: true).GetRay(0.0, 0.0).Org;
@@ -732,7 +732,7 @@ namespace ad
                         return null;
                     }
                     referencePoint = (baseAxis.Org.Clone() as Vector3);
-                    ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eTopMiddle, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                    ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strHipRafter"), baseAxis, eAxisPosture.eZHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                 }
                 if (ncNode == null)
                 {
@@ -814,7 +814,7 @@ namespace ad
                     // inverse.
                     baseAxis.Org = baseAxis.Org + result.MultNormalNotNormalize(new Vector3(0.0, 0.0, lift));
                 }
-                ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strValleyRafter"), baseAxis, eAxisPosture.eTopMiddle, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
+                ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strValleyRafter"), baseAxis, eAxisPosture.eZHorizEdge, sizes.mSize.x, sizes.mSize.y, roofElement.MatRafter);
                 if (ncNode == null)
                 {
                     return null;
@@ -990,14 +990,14 @@ namespace ad
                     return null;
                 }
                 Vector2 boardSize = this.roofElement.RoofProps.SizeValleyBoard.Clone() as Vector2;
-                eAxisPosture axisPosture = eAxisPosture.eBottomLeft;
+                eAxisPosture axisPosture = eAxisPosture.eXHorizEdgeInv;
                 // The axis is made to run upward. A reversed edge also switches the posture, so
                 // the board lies on the same face either way.
                 RayXYZ axis = new RayXYZ(withDir: true, edge.Clone() as Vector3, edge.P2, edge);
                 if (axis.Org.z > axis.End.z)
                 {
                     axis = RayXYZ.Turn180(axis);
-                    axisPosture = eAxisPosture.eBottomRight;
+                    axisPosture = eAxisPosture.eYHorizEdgeInv;
                 }
                 Matrix34 neighbourMatrix = (neighbourSurface.Crease.CreaseDataReference as RoofCrease).GetMatrix();
                 Matrix34 neighbourInverse = Matrix34.Invert(neighbourMatrix);
@@ -1575,7 +1575,7 @@ namespace ad
                     // Axes that end up 0.1 or shorter after trimming produce no beam.
                     if (templatePurlin != null && axis.Dir.Length > 0.1)
                     {
-                        NcNode beam = ncNode.CreateBeamNode(addToTree: true, templatePurlin.Name, axis, eAxisPosture.eTopLeft, templatePurlin.Size.x, templatePurlin.Size.y, templatePurlin.MatID);
+                        NcNode beam = ncNode.CreateBeamNode(addToTree: true, templatePurlin.Name, axis, eAxisPosture.eXHorizEdge, templatePurlin.Size.x, templatePurlin.Size.y, templatePurlin.MatID);
                         if (beam != null)
                         {
                             // The created beam is stored on the axis origin, so that ClippPurlins,
@@ -1847,7 +1847,7 @@ namespace ad
             // Axes of 0.1 or less give no beam. Nodes are not added to the tree here.
             if (axis.Dir.Length > 0.1)
             {
-                NcNode ncNode = parent.CreateBeamNode(addToTree: false, name, axis, eAxisPosture.eTopMiddle, size.x, size.y, roofElement.MatRafter);
+                NcNode ncNode = parent.CreateBeamNode(addToTree: false, name, axis, eAxisPosture.eZHorizEdge, size.x, size.y, roofElement.MatRafter);
                 if (ncNode != null)
                 {
                     ncNode.Typ = type;
@@ -2306,7 +2306,7 @@ namespace ad
                         // checked against the edges below.
                         if (axis.Dir.Length > 0.3)
                         {
-                            NcNode ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strRafter"), result, eAxisPosture.eTopMiddle, woodWidth, woodHeight, this.roofElement.MatRafter);
+                            NcNode ncNode = parent.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strRafter"), result, eAxisPosture.eZHorizEdge, woodWidth, woodHeight, this.roofElement.MatRafter);
                             if (ncNode != null)
                             {
                                 ncNode.Typ = 10006;
@@ -2508,7 +2508,7 @@ namespace ad
                     for (int i = 0; i < collarAxes.Count; i++)
                     {
                         RayXYZ axis = collarAxes.Item(i);
-                        NcNode collarNode = ncNode.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strCollar"), axis, eAxisPosture.eTopMiddle, templateCollarBeam.Width, templateCollarBeam.Height, roofElement.MatRafter);
+                        NcNode collarNode = ncNode.CreateBeamNode(addToTree: true, ResourceHelper.GetString("strCollar"), axis, eAxisPosture.eZHorizEdge, templateCollarBeam.Width, templateCollarBeam.Height, roofElement.MatRafter);
                         if (collarNode != null)
                         {
                             collarNode.Typ = 10010;

@@ -340,7 +340,7 @@ namespace FenviVan.MelvaTix.IxreTia
                         NcNode node =
                             new NcTree().Root.CreateBeamNode(true,
                                 ResourceHelper.GetString("strRafter"),
-                                mat2, eAxisPosture.eTopMiddle, beamAxis.Dir.Length, width,
+                                mat2, eAxisPosture.VERTICAL_SIDE, beamAxis.Dir.Length, width,
                                 height, 1);
                         if (node != null)
                         {

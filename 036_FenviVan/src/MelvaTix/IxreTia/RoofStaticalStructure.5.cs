@@ -323,7 +323,7 @@ namespace FenviVan.MelvaTix.IxreTia
                 Matrix34 mat = Matrix34.FromTwoPoints( axis.Org, axis.End);
                 // The beam runs from Org along the axis with posture TopCenter. Its length is the
                 // length of the axis, and its cross-section comes from the template.
-                NcNode node = new NcTree().Root.CreateBeamNode( true, ResourceHelper.GetString( "strTiePiece"), mat, eAxisPosture.eTopMiddle, axis.Dir.Length, cache.tiePieceTemplate.Width, cache.tiePieceTemplate.Height, 0);
+                NcNode node = new NcTree().Root.CreateBeamNode( true, ResourceHelper.GetString( "strTiePiece"), mat, eAxisPosture.TopCenter, axis.Dir.Length, cache.tiePieceTemplate.Width, cache.tiePieceTemplate.Height, 0);
                 if ( node != null)
                 {
                     // The type code 10010 marks tie-piece nodes. Its meaning comes from elsewhere

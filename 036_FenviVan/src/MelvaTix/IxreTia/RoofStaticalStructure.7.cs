@@ -516,7 +516,7 @@ namespace FenviVan.MelvaTix.IxreTia
             {
                 return null;
             }
-            NcNode node = parentNode.CreateBeamNode(false, name, ray, eAxisPosture.eTopMiddle, size.x, size.y, this.roof.MatRafter);
+            NcNode node = parentNode.CreateBeamNode(false, name, ray, eAxisPosture.Vertical, size.x, size.y, this.roof.MatRafter);
             if (node != null)
             {
                 node.Typ = typ;

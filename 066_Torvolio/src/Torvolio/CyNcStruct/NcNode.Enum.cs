@@ -83,7 +83,31 @@ namespace Torvolio.CyNcStruct
 		/// <summary>(8) Right midlle</summary>
 		eRightMiddle=8,
 		/// <summary>(9) named by the first commit's steel girder tool; its own value</summary>
-		calcLine=9
+		calcLine=9,
+		/// <summary>Postures the first commit's beam, bar, roof structure and cornice classes name; each has its own value.</summary>
+		EndHead3=10,
+		CENTER=11,
+		PositivX=12,
+		eVertical=13,
+		Height=14,
+		ePosOben=15,
+		eUPosture=16,
+		VERTICAL_SIDE=17,
+		TopCenter=18,
+		Horizontale=19,
+		WE=20,
+		eAP_XPY=21,
+		Center=22,
+		POSTURE_RECT=23,
+		POSTURE_CIRCULAR=24,
+		POSTURE_PLATE_3_FF=25,
+		eYHorizEdge=26,
+		eXHorizEdge=27,
+		eZHorizEdge=28,
+		eXHorizEdgeInv=29,
+		eYHorizEdgeInv=30,
+		/// <summary>eZHorizEdge: the roof structure's replacement beam is made with Vertical in 036 MelvaTix/IxreTia/RoofStaticalStructure.7.cs (MakeNcNode) and with eZHorizEdge in its copy in 060 ad/B.cs (CreateReplacementBeam).</summary>
+		Vertical=eZHorizEdge
 	}
 
 	/// <summary>

@@ -234,7 +234,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
             Matrix34 beamMatrix = this.GetBeamMatrix(axis);
             BaseNcBeamProperties baseNcBeamProperties = new BaseNcBeamProperties(this.mBeamProperties);
             baseNcBeamProperties.lenXEditable = lenXEditable;
-            baseNcBeamProperties.AxisPosture = eAxisPosture.eCenter;
+            baseNcBeamProperties.AxisPosture = eAxisPosture.EndHead3;
             BaseNcBeam baseNcBeam = new BaseNcBeam(base.Document, beamMatrix, base.AxisLength, baseNcBeamProperties);
             bool result;
             if (baseNcBeam != null)
@@ -276,7 +276,7 @@ namespace FenviVan.MelvaTix.Elements.BeamTools
                 Line3 axis = new Line3(this.P1, this.P2);
                 Matrix34 beamMatrix = this.GetBeamMatrix(axis);
                 BaseNcBeamProperties baseNcBeamProperties = new BaseNcBeamProperties(this.mBeamProperties);
-                baseNcBeamProperties.AxisPosture = eAxisPosture.eCenter;
+                baseNcBeamProperties.AxisPosture = eAxisPosture.EndHead3;
                 BaseRoofCrease baseRoofCrease = null;
                 BaseRoofSurface baseRoofSurface = ((Poly3W)this.CurrRoofSurface).Tag as BaseRoofSurface;
                 if (baseRoofSurface != null)

@@ -39,7 +39,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		{
 			// Starts with a fresh single-node tree holding the same defaults that ReadDefaults
 			// falls back to: length 1.0, width 0.1, height 0.2.
-			mNode = new NcTree().Root.CreateBeamNode(true, "", new Matrix34(), eAxisPosture.eCenter, 1.0, 0.1, 0.2, 1);
+			mNode = new NcTree().Root.CreateBeamNode(true, "", new Matrix34(), eAxisPosture.CENTER, 1.0, 0.1, 0.2, 1);
 
 			// create default materials only if dialog for this element is opened
 			if (createDefaultMaterials)

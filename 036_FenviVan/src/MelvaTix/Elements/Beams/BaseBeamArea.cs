@@ -382,7 +382,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             currBeamProps.Height = liveLoad.z;
           }
 
-          currBeamProps.AxisPosture = eAxisPosture.eCenter;
+          currBeamProps.AxisPosture = eAxisPosture.PositivX;
           // Axis points are area-local, so the beam frame is built locally first and then
           // multiplied by the area matrix to place it globally.
           Matrix34 beamPos = Matrix34.FromTwoPoints(axis.p1, axis.p2) * areamatrix;

@@ -43,7 +43,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             // A new tree is created for every instance, so each joint starts with its own beam
             // node with the default parameters from CreateBeamNode.
             NcTree tree = new NcTree();
-            this.Bough = tree.Root.CreateBeamNode(true, "", new Matrix34(), eAxisPosture.eCenter, 1.0, 0.1, 0.2, 1);
+            this.Bough = tree.Root.CreateBeamNode(true, "", new Matrix34(), eAxisPosture.eVertical, 1.0, 0.1, 0.2, 1);
 
             if (createDefaultMaterials)
                 CreateDefaultMaterials();

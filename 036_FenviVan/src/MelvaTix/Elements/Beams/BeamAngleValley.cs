@@ -852,7 +852,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
 
           NcTree theTree = new NcTree();
 
-          NcNode beam = theTree.Root.CreateBeamNode(true, properties.Name, line, eAxisPosture.eTopMiddle, properties.Width,
+          NcNode beam = theTree.Root.CreateBeamNode(true, properties.Name, line, eAxisPosture.Height, properties.Width,
             properties.Height, 0.0, 0);
 
           if (beam != null)

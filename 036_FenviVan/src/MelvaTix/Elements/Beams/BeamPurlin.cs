@@ -47,7 +47,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
             NcTree tree = new NcTree();
             // The bough is built from the given matrix, axis length, width and height, with the
             // axis posture set to ePosOben.
-            Bough = tree.Root.CreateBeamNode(true, properties.Name, globalMatrix, eAxisPosture.eTopMiddle, axisLen, properties.Width, properties.Height, 1);
+            Bough = tree.Root.CreateBeamNode(true, properties.Name, globalMatrix, eAxisPosture.ePosOben, axisLen, properties.Width, properties.Height, 1);
             Bough.Typ = 10008;
         }
 

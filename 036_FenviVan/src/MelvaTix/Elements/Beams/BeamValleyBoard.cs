@@ -299,7 +299,7 @@ namespace FenviVan.MelvaTix.Elements.Beams
                     BeamValleyBoardProperties beamProperties = this.BeamProperties;
                     NcTree ncTree = new NcTree();
                     double length = this.EdgeCoords.Length;
-                    NcNode ncNode = ncTree.Root.CreateBeamNode(true, beamProperties.Name, matrix, eAxisPosture.eBottomMiddle, length, beamProperties.Width, beamProperties.Height, 0);
+                    NcNode ncNode = ncTree.Root.CreateBeamNode(true, beamProperties.Name, matrix, eAxisPosture.eUPosture, length, beamProperties.Width, beamProperties.Height, 0);
                     if (ncNode != null)
                     {
                         ncNode.Attributes.CopyValuesFrom(beamProperties.Bough.Attributes);

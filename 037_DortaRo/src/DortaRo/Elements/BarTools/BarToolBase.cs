@@ -214,7 +214,7 @@ namespace DortaRo.Elements.BarTools {
 			// after a confirmed insert.
 			BarBaseProperties currProps = new BarBaseProperties(mBarProps);
 			currProps.lenXEditable = lenXEditable;
-			currProps.AxisPosture = CyNcStruct.eAxisPosture.eCenter;
+			currProps.AxisPosture = CyNcStruct.eAxisPosture.Horizontale;
 
 			BarBaseElement newBarElem = NewBarElement(barMat, currProps);
 

@@ -91,7 +91,7 @@ namespace DortaRo.Tools.BarElements
 
             BaseNcBeamProperties beamProp = new BaseNcBeamProperties(new BaseNcBeamProperties(typeof(BeamRafter), eNcBeamTypes.raft, true), this.mBarProps.Bough);
             beamProp.lenXEditable = lenXEditable;
-            beamProp.AxisPosture = eAxisPosture.eCenter;
+            beamProp.AxisPosture = eAxisPosture.WE;
 
             BeamRafter insertedRafter = new BeamRafter(crease.Document, barMatrix, rafterLine.Length, beamProp);
             if (insertedRafter != null)

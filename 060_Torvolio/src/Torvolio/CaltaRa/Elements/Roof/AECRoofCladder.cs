@@ -1095,7 +1095,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
 				// The beam is shifted sideways by the shift value so the valley line sits where
 				// the two projected halves meet, rather than at the beam's centre.
 				beamMatrix = Matrix34.Translation(0.0, shift, 0.0) * beamMatrix;
-				NcNode valleyNode = parent.CreateBeamNode(true, "valleyMetal", beamMatrix, eAxisPosture.eBottomMiddle, valleyRay.Dir.Length, totalWidth, roofElement.RoofProps.CladdingProps.CladdingThickness + roofElement.RoofProps.CladdingProps.ValleyFlushingWidth, roofElement.matCladding);
+				NcNode valleyNode = parent.CreateBeamNode(true, "valleyMetal", beamMatrix, eAxisPosture.eAP_XPY, valleyRay.Dir.Length, totalWidth, roofElement.RoofProps.CladdingProps.CladdingThickness + roofElement.RoofProps.CladdingProps.ValleyFlushingWidth, roofElement.matCladding);
 				if (valleyNode == null) {
 					return null;
 				}

@@ -1911,7 +1911,7 @@ namespace Torvolio.CaltaRa.Elements.Roof
                         Line3 axis = (Line3)rfs.ReferenceEdge.Clone();
                         axis.p1.z = levelZ;
                         axis.p2.z = levelZ;
-                        NcBaseNode resultNode = root.CreateBeamNode(true, "Wall", axis.p1, axis.p2, eAxisPosture.eCenter, 0.1, height, matWallDiffSolid);
+                        NcBaseNode resultNode = root.CreateBeamNode(true, "Wall", axis.p1, axis.p2, eAxisPosture.Center, 0.1, height, matWallDiffSolid);
                         resultNode.Tag = rfss[i];
                     }
                 }
