@@ -187,10 +187,10 @@ namespace DortaRo.Elements.BarElements
                 if (newbbprop.Bough.Clients.Count != oldbbprop.Bough.Clients.Count)
                 {
                     // zusätzliche Winkelbearbeitung -> das wäre als Manuell
-                    newbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
-                    newbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
-                    oldbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
-                    oldbbprop.SetManuelFlag(ComponentManuelFlags.geometrical);
+                    newbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefined);
+                    newbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefinedCutAxis);
+                    oldbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefined);
+                    oldbbprop.SetManuelFlag(ComponentManuelFlags.BManualDefinedCutAxis);
                 }
             }
         }
@@ -333,7 +333,7 @@ namespace DortaRo.Elements.BarElements
                     return;
                 if (viewMan is ViewManTopView)
                 {
-                    Boolean manuel = NcBaseProperties.IsManuel(ComponentManuelFlags.geometrical);
+                    Boolean manuel = NcBaseProperties.IsManuel(ComponentManuelFlags.BManualDefined);
                     // lineproperties
                     LineProperties lineProps = null;
 
@@ -357,7 +357,7 @@ namespace DortaRo.Elements.BarElements
                 }
                 else if (viewMan is ViewManSection)
                 {
-                    Boolean manuel = FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.geometrical);
+                    Boolean manuel = FlagSet.AnyFlagsSet(NcBaseProperties.ManuelStatus, (int)ComponentManuelFlags.BManualDefined);
                     var param = new AECEventArgs(viewMan, eAECEventArgsDescription.ProvideTopSectionLinestyle);
 
                     // Listeners may supply a section line style. When none is returned, the manual
@@ -456,7 +456,7 @@ namespace DortaRo.Elements.BarElements
         {
             base.OnPastedObject(eventArgs);
             // A pasted part is flagged as manually defined for large-angle cuts.
-            SetManuel(ComponentManuelFlags.geometrical);
+            SetManuel(ComponentManuelFlags.BManualDefinedCutLargeAngle);
         }
 
         ///<summary> Create the visualization object
@@ -781,7 +781,7 @@ namespace DortaRo.Elements.BarElements
                 ConstructSolidGeometry();
                 // The geometry is rebuilt before the part is flagged manual. When the axis move
                 // fails, nothing changes.
-                SetManuel(ComponentManuelFlags.geometrical);
+                SetManuel(ComponentManuelFlags.BManualDefined);
                 return true;
             }
             return false;
@@ -801,7 +801,7 @@ namespace DortaRo.Elements.BarElements
             // again.
             if (ManualOverride == false)
             {
-                if (IsManuel(ComponentManuelFlags.geometrical))
+                if (IsManuel(ComponentManuelFlags.BManualDefined))
                     return true;
                 return false;
             }

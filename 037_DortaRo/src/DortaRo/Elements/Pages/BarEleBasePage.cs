@@ -466,7 +466,7 @@ namespace DortaRo.Elements.Pages
                 InitCrossectionC(bouProps);
                 Highlight(bouProps);
  
-                bool isActive = bouProps.IsManuel(ComponentManuelFlags.geometrical);
+                bool isActive = bouProps.IsManuel(ComponentManuelFlags.ManuelGeom);
                 boxManuelProcessing.Enabled = isActive;
                 btDeleteEdits.Enabled = isActive;
                 result = UpdateDialogDataResult.Success;

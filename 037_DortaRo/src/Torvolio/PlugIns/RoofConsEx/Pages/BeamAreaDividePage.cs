@@ -82,7 +82,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 		private bool TrussFlagSet(BeamDivideProperties rbd)
 		{
 			return FlagSet.AnyFlagsSet(rbd.ManuelStatus,
-				(int)ComponentManuelFlags.geometrical);
+				(int)ComponentManuelFlags.ManuelDivide_Truss);
 		}
 
 		/// <summary>
@@ -173,7 +173,7 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 
 					if (chkManuelEleOverride.Checked)
 					{
-						rbd.ManuelStatus |= (int)ComponentManuelFlags.geometrical;
+						rbd.ManuelStatus |= (int)ComponentManuelFlags.ManuelDivide_Truss;
 					}
 					else
 					{
