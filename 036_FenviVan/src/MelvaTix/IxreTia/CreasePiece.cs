@@ -143,7 +143,7 @@ namespace FenviVan.MelvaTix.IxreTia
                     eTiePieceLocation location = template.Location;
                     // Other locations get no displacement. Middle alignment moves the plane by the
                     // rafter height, and the other alignments by the template's cut projection.
-                    if (location == eTiePieceLocation.eAbove || location == eTiePieceLocation.eBetween || location == eTiePieceLocation.eFree)
+                    if (location == eTiePieceLocation.eOnRafter || location == eTiePieceLocation.eBesideRafter || location == eTiePieceLocation.eFree)
                     {
                         switch (template.Alignment)
                         {

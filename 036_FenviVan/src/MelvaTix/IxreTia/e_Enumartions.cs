@@ -219,7 +219,14 @@ namespace FenviVan.MelvaTix.IxreTia
 		eBelow,
 		eAbove,
 		eBetween,
-		eFree
+		eFree,
+		/// <summary>Locations the first commit's crease pieces and section pair name; each has its own value.</summary>
+		eDefault,
+		eOnRafter,
+		eBesideRafter,
+		/// <summary>eAbove and eDefault: the first commit's roof profile preview (037 RoofConsEx/RoofProfile/Preview/ProfileDrawManager.cs) clips the ridge strap and the tie pieces to the purlin for BeforePurlin or InterIfFound where its copy, 036 IxreTia/SectionPair/SectionPairCalculator.cs, tests eAbove or eDefault.</summary>
+		BeforePurlin = eAbove,
+		InterIfFound = eDefault
 	}
 
 	/// <summary>

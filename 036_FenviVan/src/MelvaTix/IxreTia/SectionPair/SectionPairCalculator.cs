@@ -361,7 +361,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 			// A tie above the purlin, or at the default location, is clipped to the ridge purlin
 			// outline, so only the overlap is drawn.
-			if (sec.RidgeStraps.Location == eTiePieceLocation.eAbove || sec.RidgeStraps.Location == eTiePieceLocation.eBelow)
+			if (sec.RidgeStraps.Location == eTiePieceLocation.eAbove || sec.RidgeStraps.Location == eTiePieceLocation.eDefault)
 			{
 				TemplatePurlin createdPurlin = null;
 				Poly2Ex polyEx1 = null;
@@ -446,7 +446,7 @@ namespace FenviVan.MelvaTix.IxreTia.SectionPair
 
 						// && binds tighter than ||, so the purlin index test applies only to the
 						// default location; both locations clip against the purlin.
-						if (E.Location == eTiePieceLocation.eAbove || E.Location == eTiePieceLocation.eBelow && E.PurlinIndex > -1)
+						if (E.Location == eTiePieceLocation.eAbove || E.Location == eTiePieceLocation.eDefault && E.PurlinIndex > -1)
 						{
 							TemplatePurlin createdPurlin1 = null;
 							TemplatePurlin createdPurlin2 = null;

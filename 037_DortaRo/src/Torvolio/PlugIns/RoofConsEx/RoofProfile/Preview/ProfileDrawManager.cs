@@ -499,8 +499,8 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
       // The tags are cleared so that the drawn ridge strap carries no object reference.
       ridgePoly.Points[0].Tag = null;
       ridgePoly.Points[1].Tag = null;
-      if (secL.RidgeStraps.Location == eTiePieceLocation.eBelow ||
-        secL.RidgeStraps.Location == eTiePieceLocation.eBetween)
+      if (secL.RidgeStraps.Location == eTiePieceLocation.BeforePurlin ||
+        secL.RidgeStraps.Location == eTiePieceLocation.InterIfFound)
       {
         TemplatePurlin ridgePurlin = null;
         Poly2Ex ridgePurlinPoly = null;
@@ -592,8 +592,8 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile.Preview
         tpPoly = tp.CreateTiePiecePoly(sec.MirrorPosition, sec.Mirroring,
           tpDrillHoles, rafDrillHoles, purlinHoles);
 
-        if (tp.Location == eTiePieceLocation.eBelow ||
-          tp.Location == eTiePieceLocation.eBetween &&
+        if (tp.Location == eTiePieceLocation.BeforePurlin ||
+          tp.Location == eTiePieceLocation.InterIfFound &&
           tp.PurlinIndex > -1)
         {
           TemplatePurlin purlin = null;
