@@ -74,7 +74,10 @@ namespace FenviVan.MelvaTix.Elements.Beams
 		/// Division with variable or fixed spacing between the parts.
 		/// </summary>
 		between_variable,
-		between_invariable
+		between_invariable,
+		/// <summary>The first commit's beam area divide page (037 RoofConsEx/Pages/BeamAreaDividePage.cs) shows tab 0 for a ParamDivideInvariable divider and tab 1 otherwise ("Tab 0 is the invariable divider and tab 1 the variable one"), and switches tab 0 to Invariable, tab 1 to VarFree.</summary>
+		Invariable = between_invariable,
+		VarFree = between_variable
 	}
 
 	/// <summary>

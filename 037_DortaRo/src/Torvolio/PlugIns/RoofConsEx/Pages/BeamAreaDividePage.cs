@@ -272,10 +272,10 @@ namespace Torvolio.PlugIns.RoofConsEx.Pages
 				switch (tabindex)
 				{
 					case 0:
-						res = rbd.ChangeDividerType(eDivideType.between_invariable);
+						res = rbd.ChangeDividerType(eDivideType.Invariable);
 						break;
 					case 1:
-						res = rbd.ChangeDividerType(eDivideType.between_variable);
+						res = rbd.ChangeDividerType(eDivideType.VarFree);
 						break;
 				}
 
