@@ -247,7 +247,11 @@ namespace FenviVan.MelvaTix.IxreTia
 	{
 		eParallel,
 		eVertikal,
-		eVertikalTop
+		eVertikalTop,
+		/// <summary>The first commit's battens form (037 RoofConsEx/RoofProfile/RoofBattensForm.cs) casts its eaves type combo index to eEavesType and back; FillEavesTypes adds the items Parallel, Vertical, VerticalTop in that order.</summary>
+		Parallel = eParallel,
+		Vertical = eVertikal,
+		VerticalTop = eVertikalTop
 	}
 
 	/// <summary>

@@ -307,7 +307,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
         {
           // Parallel: the reference is where the line through eaves points 1 and 2 meets the
           // rafter line. Dashed lines connect that point to eaves point 1 and to the rafter start.
-          case eEavesType.eParallel:
+          case eEavesType.Parallel:
           {
             var eavesPoint = new Vector2(eavesPoly.Points[1]);
             var cutPoint = new Vector2();
@@ -336,7 +336,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
           }
           // Vertical measures from eaves point 1 and VerticalTop from eaves point 2. Both draw a
           // dashed guide down to the dimension and use text height 3.
-          case eEavesType.eVertikal:
+          case eEavesType.Vertical:
           {
             var eavesPoint = eavesPoly.Points[1];
             var lp = new LineProperties(0.1f, Color.Blue);
@@ -348,7 +348,7 @@ namespace Torvolio.PlugIns.RoofConsEx.RoofProfile
             AddMeasure(dimension, 3.0, 0.0);
             break;
           }
-          case eEavesType.eVertikalTop:
+          case eEavesType.VerticalTop:
           {
             var eavesPoint = eavesPoly.Points[2];
             var lp = new LineProperties(0.1f, Color.Blue);
