@@ -122,7 +122,11 @@ namespace Torvolio.CyNcStruct
 		/// <summary>
 		/// (1) change (preferably) the parameter of solids (with/without changing the type of solids)
 		/// </summary>
-		eChangeParameter
+		eChangeParameter,
+		/// <summary>
+		/// (2) named by the first commit's roof shape (restricted generation levels); its own value
+		/// </summary>
+		eNcGenLevelNone
 	}
 	
 	/// <summary>

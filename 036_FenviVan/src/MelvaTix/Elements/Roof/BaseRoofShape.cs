@@ -3306,7 +3306,7 @@ namespace FenviVan.MelvaTix.Elements.Roof
 
         public void SetRestrictGenLevelList()
         {
-            NcGenLevelElement genLevel = new NcGenLevelElement(eNcGenLevelType.eSolidsNoGenerate);
+            NcGenLevelElement genLevel = new NcGenLevelElement(eNcGenLevelType.eNcGenLevelNone);
             NcTree.GenLevelListClear();
             // Levels 200, 210 and 400 are set to none when timber details are skipped; the list is
             // always cleared in finally.
