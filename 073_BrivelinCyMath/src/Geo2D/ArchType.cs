@@ -21,5 +21,7 @@ namespace Torvolio.CyMath.Geo2D
     QuarterTurn,
     /// <summary>Named by the first commit's casement parameters; drawn as the half ellipse like Semi.</summary>
     SemiCircular,
+    /// <summary>Named by the first commit's half arch casement (its type name); its own value.</summary>
+    ArchTypePointed,
   }
 }

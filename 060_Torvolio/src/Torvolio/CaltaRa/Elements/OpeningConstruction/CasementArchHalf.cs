@@ -57,7 +57,7 @@ namespace Torvolio.CaltaRa.Elements.OpeningConstruction
         public override string GetTypeName()
         {
             // Pointed arches get their own label.
-            if (ArchType == ArchType.Pointed)
+            if (ArchType == ArchType.ArchTypePointed)
                 return ResourceHelper.GetString("strCasementArchHalfPointed");
             else
                 return ResourceHelper.GetString("strCasementArchHalf");
